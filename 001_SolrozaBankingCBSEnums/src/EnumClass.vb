@@ -5578,13 +5578,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum VoucherTypesEnum
-        Transfer
         Loan
-        Debit
         ZeroBatchID
         CashVoucher
-        Credit
-        Receipt
         ReceivedCheque
         ReceivedDraft
         Voucher
@@ -5596,8 +5592,6 @@ Public Class EnumClass
         LoanRepayment
         Loan_Interest_Party
         Penal_Interest
-        LoanPayament
-        System
         AutoTransferVoucher
         CleaingTransferVoucherType
         PaymentVoucher
@@ -5605,34 +5599,23 @@ Public Class EnumClass
         BISP
         CardCharges
         CreditVoucher
-        LoanCharges
         DemandDraft
-        Cash_Voucher
         BCCTT
-        Saving
         OTHERSVOUCHER
         BIDDEPOSIT
         Pointer
         HCVault
         Cashier
         FRANKING_CHARGES
-        Cash
         MONEY_TRANSFER
-        TRAVELLER_CHEQUE
         RECEIPTS_AND_PAYMENTS_VOUCHER
         TOKEN
         MATURED_DEPOSIT_COLLECTION
         COLLECTION_AGENT_COMMISSION
-        Others
-        Other
         PO
-        CR_Clearing
-        DR_Clearing
-        vtTransfer
         NotSet
         NEFT
         RTGS
-        Clearing
         CASH_INTEREST_CALC_CHARGES_VOUCHER
         CashReceiptVoucher
         InwardReturnClearingVoucher
@@ -5663,21 +5646,17 @@ Public Class EnumClass
         ClearingPosting
         Clg_Transfer
         ClgDisb
-        RDInstl
         LoanClgAchq
         BCC_CR
         LoanClgReversal
         RDInstlReversal
-        Payment
         Cash_Credit_Voucher
-        Clearing_Credit
         VoucherPayment
         CommemoriveDespatchReceipt
         vtCommemoCustIsuueHoLost
         ServiceLogVch
         VT_COMMEMORATIVE_ISSUE_RETURN_HO
         VchrDailyDeposit
-        Vchr_Journal_Credit
         DailyCommCredit
         VchrDailyDepCommSecAcnoCr
         ReceiptVoucher
@@ -5696,19 +5675,15 @@ Public Class EnumClass
         LoanPenalCredit
         LoanInterestCredit
         LoanChargesCredit
-        LoanDisbursement
         LoanPenalDebit
         LoanInterestDebit
         LoanChargesDebit
         LoanClosureDebit
         PPFDeposit
-        PPFTransfer
-        PPFWithdrawal
         TppTransfer
         CashPensionPayment
         ClearingPensionPayment
         TransactionKAVACHpay
-        TransactionCash
         SellInsurance
         InwardClgCredit
         InwardInwardClg
@@ -5722,7 +5697,6 @@ Public Class EnumClass
         ContraVoucher
         JournalVoucher
         FundTransferDr
-        PostageCharges
         Reversal
         LooseBookPayment
         MTT
@@ -5732,13 +5706,10 @@ Public Class EnumClass
         ReIssue
         IBITIssue
         IBITResponse
-        trncustpistran
         trnoutwardreturn
         trnfccb
         trnlongterm
-        trnpayorder
         trnlragdr
-        trndd
         trnfundtransferred
         trnfundreceived
         trninternalvch
@@ -5756,15 +5727,12 @@ Public Class EnumClass
         TDTDS
         BIWRUDep
         BIWLUDep
-        Deposit
         SystemVoucher
         CloseDeposit
         MaturityWithdrawRenew
         ADepWithCombWDV
-        PreMatureWithdraw
         PartWithIntWithdraw
         BulkDepWithCombine
-        CashDep
         JVNOCR
         CashPayment
         CashRecInstallRec
@@ -5772,10 +5740,7 @@ Public Class EnumClass
         TDSServiceTaxDeduction
         PartWithdraw
         CashPreClosureAfterMaturity
-        CPCS
-        TrfVoucher
         HOTrfVoucher
-        vtLockerTransaction
         vtPensionPayment
         NDCReject
         InterestReceived
@@ -5795,25 +5760,19 @@ Public Class EnumClass
         ROI_PRINCIPAL
         BAI_PRINCIPAL
         HP_PRINCIPAL
-        GENERAL_VOUCHER
         PRINCIPAL_DISBURSEMENT
         DISBURSEMENT_CHARGES
         Inter_Branch_Clearning
         Account_DR_Charges
-        Transfer_Voucher
         Deposit_Voucher
         LoanRecovery
         RDOpening
         RDInstallment
         InterBranch
         TDOpening
-        TDRenewal
         TDInterestTransfer
-        TDClosure
         RDClosure
         TDPrematureClosure
-        eclearing
-        eibit
         TDRDClosing
         LoanInterestCollection
         CollectionOverDue
@@ -5833,9 +5792,6 @@ Public Class EnumClass
         PtrGold
         PtrOther
         TellCashPayment
-        JournalCreditTran
-        ePayOrder
-        eTransfer
         eTDInterestPayable
         GovtPNCollnCash
         GovtPNCollnTransfer
@@ -5843,7 +5799,6 @@ Public Class EnumClass
         ThirdPartyProdTrn
         Checkpoint
         NRETransaction
-        PensionCashPayment
         PensionXferPayment
         PIS
         CPCSTransaction
@@ -5894,7 +5849,6 @@ Public Class EnumClass
         UnclaimedDeposittoGhatak
         TodInterestRecovery
         ComputerCharges
-        CashReceipt
         PettyCashPayment
         PettyCashReceipt
         PettyJrnl
@@ -5960,12 +5914,10 @@ Public Class EnumClass
         VKP_RECEIPT
         VKP_PMT
         FDR_CLOS_INT
-        CPCS_TRAN
         BankOverdraft
         Debit_Reversal
         RecPayId
         Auto
-        Contra
         NormalTJV
         BRICS
         ICBS
@@ -5975,7 +5927,6 @@ Public Class EnumClass
         InterestPayCreDisperseVoucher
         InterestPayableContraVoucher
         DDS
-        RD
         PCWith2BrS
         AnyReport
         GeneralVoucher
@@ -5983,7 +5934,6 @@ Public Class EnumClass
         Interest
         TDTransfer
         RDAQMTI
-        Journal
         BankCommisionVoucher
         DD_Commission
         IntApplInRecon
@@ -5998,7 +5948,6 @@ Public Class EnumClass
         CancelSqrOffBrGWC
         CancelNewCashFromHO
         TransactionVoucher
-        VchTypeContra
         Savings
         FixedDeposit
         BankGuarantee
@@ -6007,32 +5956,22 @@ Public Class EnumClass
         VTLetterOfCreditAcCancel
         SystemGenerated
         GLTransfer
-        MiscTrn
         LoanProcessingCharges
         enmVTTransferClearingVoucher
-        enmVTCashDeposit
         LoanRebate
-        BC
         LoanSubsidy
-        eGeneralVoucher
         PayVoucher
         Lot_Received
         Lot_Merged
         LotSend
         Int7Effect
-        vcFDClosed
-        vcTDClosed
         FDChequeInterestPayment
         Normal
-        enuCash
-        enVoucher
         OBCCredit
         OCCCredit
         CashLedger
         TransferLedger
         CorrectnCtrlLdgr
-        CreditVouchers
-        DebitVouchers
         CashCreditRecovery
         ExForeignCurrencyReceiptPayment
         TransferVoucher
@@ -6043,22 +5982,16 @@ Public Class EnumClass
         Rec_Pay_ContraVch
         Rec_Pay_DebitVoucher
         PuklaVoucher
-        RDVoucher
         IBCreditVoucher
         IBCreditWithdrawalVoucher
         IBDebitWithdrawalVoucher
         vtfDPositSubstitution
-        vtfContra
         vtfPAIDVoucher
-        vtfDDVoucher
         vtfRenewalVoucher
-        vtfCashVoucher
-        eTransferVoucher
         DepositPayment
         PAYMENTTOACCOUNT
         PAYORDERISSUE
         PAYMENTTOLOCKER
-        TT
         DDPO
         INTERBRANCCRED
         INTERBANKRTGSDRAFTISSUE
@@ -6069,10 +6002,8 @@ Public Class EnumClass
         BuyDrafts
         FdIntPaymentReversal
         FdIntPayment
-        FdConversion
         ReverseDepTransferDebit
         ReverseChequeDebit
-        CashCredit
         ReverseDepTransferCredit
         ReverseChequeCredit
         TransactionReversal
@@ -6083,11 +6014,9 @@ Public Class EnumClass
         VAT
         ReverseEntry
         TransferIn
-        JournalVouchear
         CommemorativeStockReceivedEntry
         Local_Shroff
         BankVoucher
-        enmVoucherPayment
         ClearingVoucher
         SpeedClearingReceipt
         SpeedClearingPayment
@@ -6098,13 +6027,10 @@ Public Class EnumClass
         JV_InterestReceivableCompounding
         TP_OD_InterestPayable
         TP_InterestPayable_PM
-        vbTransferDebit
-        vbLoanRecovery
         vbSystemIntFree
         vbChargesByTransfer
         vbSystemCharges
         vbPartyInterest
-        vbPanelInterest
         vbChargesEffect
         GLCredit
         GLDebit
@@ -6116,12 +6042,9 @@ Public Class EnumClass
         CO
         REBO
         SPCO
-        DD
         vtSTDClosing
         vtSTDDisbursementInterest
-        vtPayment
         vtCreditAdvices
-        vtFixedDeposit
         vtOverdueFDClosing
         vtRDInstallmentPayable
         vtOverdueLoanRecovery
@@ -6131,7 +6054,6 @@ Public Class EnumClass
         CreditReceiptVoucher
         GovtCollection
         HOTrans
-        MT
         UtilityCollection
         OpenDD
         OpenTC
@@ -6142,15 +6064,11 @@ Public Class EnumClass
         InstruClearingChrg
         DraftGenerationTrn
         DraftTrn
-        DraftPaymentTrn
         TravellersCheque
         BCTCTrn
         IBTrn
         ibitcom
-        RecoverLoans
         RecoveryLoans
-        DemandDrafts
-        PayOrders
         GovtFAExpenses
         SBFAEmi
         CashPayment_Multiple_Dr
@@ -6172,8 +6090,6 @@ Public Class EnumClass
         ChargesRecover
         BCPO
         LOCKER_RENEWAL
-        vtLocker
-        vtOthers
         Cash_Deposit_by_Drawee
         IR_Returned_Charges
         StandardVoucher
@@ -6220,7 +6136,6 @@ Public Class EnumClass
         LooseChequeKhata
         TDReceipt
         VR_VoucherPayment
-        cLoanDisbursement
         cDebitAdvice
         cLoanReceipt
         SalaryDisbursalVoucher
@@ -6229,8 +6144,6 @@ Public Class EnumClass
         LoanRepayConcessionPenal
         LoanRepayConcessionCharges
         LoanRepayRev
-        LoanRepay
-        LoanDisbursementRev
         Basic
         DebitVoucher
         TellerAccountVchr
@@ -6264,14 +6177,9 @@ Public Class EnumClass
         CPCSPurchase
         CPCSRedemption
         Voucher_Daily_Deposit_Memo_Payment
-        Voucher_Journal
         Voucher_Service_Charge
-        Voucher_Transfer
-        cNotSet
-        cCRVoucher
         CashDepositPost
         ContraCredit
-        adjustments
         SelfDeposit
         PrimaryRepayment
         EstimatedRepayment
@@ -6283,8 +6191,6 @@ Public Class EnumClass
         ChradiRepayment
         LoanIssue
         InterestGeneration
-        vchRecurringDepositInstalment
-        vchFixedDeposit
         vchFixedDepositPartWithdrawal
         vchFixedDepositInstalment
         vchFixedDepositInstalmentPartWithdrawal
@@ -6297,12 +6203,9 @@ Public Class EnumClass
         vchInterestPayable
         vchLnDepIntersetPayable
         vchInterestTDS
-        vchInterestPayment
         vchMoneyBackPayment
         gVchHODraftPayment
         gVchGenericVoucher
-        gVchPayOrderPayment
-        gVchDraftPayment
         gVchIBITPayment
         gVchIBITReversal
         gVchICCPayment
@@ -6316,14 +6219,11 @@ Public Class EnumClass
         gVchARBReleasePayment
         gVchFDIPayment
         gVchDailyFDIPayment
-        gVchGovt
-        gVchUtilityVoucher
         gVchLockerRentPay
         gVchBLPrincipalRepayment
         PayOrderCancel
         PayOrderPayment
         DDCancel
-        DDVoucher
         BCVoucher
         BreakDepositPenal
         Remittance
@@ -6363,23 +6263,17 @@ Public Class EnumClass
         JVFTBankToDeposit
         vLoanAdvRecoverD
         vLoanPreclosing
-        vLoanSubsidy
         vConsolidtFromCR
         vConsolidtFromDR
         vTDDepositScheme
-        vRDs
         vCustPIS
         vDDIsuue
         vreversalDDissue
         vIBIT
-        vCash
         CashDepositSlip
         NonCash
         LoanInstallment
-        PenalReceived
-        ChargesReceived
         LnAddlSilentInt
-        LoanDisbursment
         DrORCr
         PtrCommCash
         TellerClosingCashTfr
@@ -6412,7 +6306,6 @@ Public Class EnumClass
         Cash_Debit_Voucher
         Chest_Clearing_Deposit_Voucher
         Clg_Debit_Voucher_Return
-        Deposits
         IDBI_ReferenceCode
         LoanPayment
         MOF_Clg_Debit_Voucher

@@ -269,10 +269,10 @@ Public Class Service1
                         .ChequeDate = dWorkingDate
                         If lTDBatchNo > 0 Then .TDBatchNumber = lTDBatchNo
                         If lScrollID > 0 Then .ScrollID = lScrollID
-                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                         .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.POFC
                         AcBaseType = .gBaseType(.AcNo)
-                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                         .EntryNode = 999
                         .EntryTime = Now
                         .AuthorisationNode = 999
@@ -336,13 +336,13 @@ Public Class Service1
                     .ChequeDate = dWorkingDate
                     If lTDBatchNo > 0 Then .TDBatchNumber = lTDBatchNo
                     If lScrollID > 0 Then .ScrollID = lScrollID
-                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.POFC
                     AcBaseType = .gBaseType(.AcNo)
                     If AcBaseType = Enums.EnumClass.BaseTypeEnum.LoanAccounts Then
                         .VoucherType = EnumClass.VoucherTypesEnum.Loan
                     Else
-                        .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                        .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                     End If
                     .EntryNode = 999
                     .EntryTime = Now
@@ -422,7 +422,7 @@ Public Class Service1
                                 .Particulars = "RTGS : " & ldtLoanIn.Rows(i).Item("SenderName") & " Cr A/c No " & ldtLoanIn.Rows(i).Item("UpdAcNo") & " UTR " & ldtLoanIn.Rows(i).Item("TrnRefNo").ToString
                                 .AcNo = lClearAcNo
                                 .TrnType = 3
-                                .VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                                 .BranchCode = lBranchCodePOFC
                                 If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                                     WriteLog(i & " - Insert thru SP done 2 ")

@@ -45,7 +45,7 @@ Partial Public Class bNpaCal
                     If mIntIndAcno > 0 Then
                         .AcNo = mIntIndAcno : .BranchCode = gBranchCode(pAcno) : .AcType = gAccountType(.AcNo)
                         .CrDr = TransactionNatureEnum.Debit : .TrnType = TransType.Contra
-                        .VoucherType = VoucherTypesEnum.Debit : .VoucherTakenFrom = ModuleTypesEnum.Advances
+                        .VoucherType = VoucherTypesEnum.DebitVoucher : .VoucherTakenFrom = ModuleTypesEnum.Advances
                         ' Debit on the indicated interest account and credit on the receivable
                         ' account, same amount, so the contra pair balances.
                         .Particulars = "Receivable Interest Reversed Against Party A/c# " & pAcno : .Amount = pIntInd3Amt : .OperatorID = pOpr

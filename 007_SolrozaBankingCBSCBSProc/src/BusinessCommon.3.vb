@@ -75,8 +75,8 @@ Partial Public Class BusinessCommon
                     ' Only Credit, ReceivedCheque and ReceivedDraft pick a payable account.
                     ' Receipt and every other type leave it at zero and stop at the check
                     ' below.
-                    Case EnumClass.VoucherTypesEnum.Credit, EnumClass.VoucherTypesEnum.Receipt, EnumClass.VoucherTypesEnum.ReceivedCheque, EnumClass.VoucherTypesEnum.ReceivedDraft
-                        If pObjDailyTrn.VoucherType = EnumClass.VoucherTypesEnum.Credit Then
+                    Case EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.ReceiptVoucher, EnumClass.VoucherTypesEnum.ReceivedCheque, EnumClass.VoucherTypesEnum.ReceivedDraft
+                        If pObjDailyTrn.VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher Then
                             dblGLPayableAcno = .GetGlPayableAcno(pObjDailyTrn.BranchCode, EnumClass.RemittanceParam.CashPayable, pObjDailyTrn.AcNo)
 
                         ElseIf pObjDailyTrn.VoucherType = EnumClass.VoucherTypesEnum.ReceivedCheque Then

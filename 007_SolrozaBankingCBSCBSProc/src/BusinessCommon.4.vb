@@ -106,7 +106,7 @@ Partial Public Class BusinessCommon
                                     Else
                                         .Particulars = "Other Charges"
                                     End If
-                                    .VoucherType = VoucherTypesEnum.Transfer
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                     .BranchCode = pobjDaily.BranchCode
                                     .VoucherTakenFrom = pobjDaily.VoucherTakenFrom
                                     .ScrollID = pobjDaily.ScrollID
@@ -170,14 +170,14 @@ Partial Public Class BusinessCommon
                                     If objChgDetails.ChargesType = 1 Then
                                         .VoucherType = VoucherTypesEnum.InterBranchAccounting
                                     Else
-                                        .VoucherType = VoucherTypesEnum.Transfer
+                                        .VoucherType = VoucherTypesEnum.TransferVoucher
                                     End If
                                 ElseIf (getBankNature = BankNatureEnum.CoOperativeBank _
                                         Or getBankNature = BankNatureEnum.Bank) _
                                           And Me.gBaseType(.AcNo) = BaseTypeEnum.OtherAccount Then
                                     .VoucherType = VoucherTypesEnum.InterBranchAccounting
                                 Else
-                                    .VoucherType = VoucherTypesEnum.Transfer
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                 End If
                                 .BranchCode = pobjDaily.BranchCode
                                 .VoucherTakenFrom = pobjDaily.VoucherTakenFrom

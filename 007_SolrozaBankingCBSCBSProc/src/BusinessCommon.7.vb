@@ -304,7 +304,7 @@ Partial Public Class BusinessCommon
                     ElseIf bytIntIndtype = 3 Then
                         .VoucherType = VoucherTypesEnum.GeneralCredit
                     Else
-                        .VoucherType = VoucherTypesEnum.LoanPayament
+                        .VoucherType = VoucherTypesEnum.LoanPayment
                     End If
                 ElseIf bytIntIndtype = 3 Or bytIntIndtype = 5 Then
                     If bytBaseType = ModuleTypesEnum.BaseGLTrn Then
@@ -314,7 +314,7 @@ Partial Public Class BusinessCommon
                     End If
                     .SystemGenerated = YesNoEnum.Yes
                 ElseIf bytIntIndtype = 8 Then
-                    .VoucherType = VoucherTypesEnum.LoanPayament
+                    .VoucherType = VoucherTypesEnum.LoanPayment
                     .SystemGenerated = YesNoEnum.Yes
                 End If
             End With
@@ -348,7 +348,7 @@ Partial Public Class BusinessCommon
                             .VoucherType = VoucherTypesEnum.LoanRepayment
                         End If
                     ElseIf bytIntIndtype = 8 Then
-                        .VoucherType = VoucherTypesEnum.LoanPayament
+                        .VoucherType = VoucherTypesEnum.LoanPayment
                     End If
 
                     .SystemGenerated = YesNoEnum.Yes
@@ -370,7 +370,7 @@ Partial Public Class BusinessCommon
                         .TrnType = 3
 
                         .Particulars = pstrParticulars & " Payable Revers For A/c " & dblAcno
-                        .VoucherType = VoucherTypesEnum.LoanPayament
+                        .VoucherType = VoucherTypesEnum.LoanPayment
                         .SystemGenerated = YesNoEnum.Yes
                     End With
                     sSaveDailyTrn(objDaily)
@@ -383,7 +383,7 @@ Partial Public Class BusinessCommon
                     .CrDr = TransactionNatureEnum.Credit
                     .TrnType = 3
                     .Particulars = pstrParticulars & " Receivable Revers For A/c " & dblAcno
-                    .VoucherType = VoucherTypesEnum.LoanPayament
+                    .VoucherType = VoucherTypesEnum.LoanPayment
                     .SystemGenerated = YesNoEnum.Yes
 
                 End With

@@ -252,7 +252,7 @@ ExitHandler:
                             .TrnType = 26
                             .Amount = objAc.AccountMaster.InterestInd7
                             .Particulars = ""
-                            .VoucherType = VoucherTypesEnum.System
+                            .VoucherType = VoucherTypesEnum.SystemVoucher
                             .BranchCode = objAc.BranchCode
                             .VoucherTakenFrom = ModuleTypesEnum.TransferVoucherForLoanDueSilentInt
                             .SystemGenerated = 1
@@ -265,7 +265,7 @@ ExitHandler:
                             .TrnType = 21
                             .Amount = objAc.AccountMaster.InterestInd7
                             .Particulars = ""
-                            .VoucherType = VoucherTypesEnum.System
+                            .VoucherType = VoucherTypesEnum.SystemVoucher
                             .BranchCode = objAc.BranchCode
                             .VoucherTakenFrom = ModuleTypesEnum.TransferVoucherForLoanDueSilentInt
                             .SystemGenerated = 1
@@ -278,7 +278,7 @@ ExitHandler:
                             .TrnType = 21
                             .Amount = objAc.AccountMaster.InterestInd7
                             .Particulars = ""
-                            .VoucherType = VoucherTypesEnum.System
+                            .VoucherType = VoucherTypesEnum.SystemVoucher
                             .BranchCode = objAc.BranchCode
                             .VoucherTakenFrom = ModuleTypesEnum.TransferVoucherForLoanDueSilentInt
                             .SystemGenerated = 1

@@ -496,7 +496,7 @@ Public Class bAcTypeTransfer
                     .TrnType = TransactionTypeEnum.Transfer 'U3-6-2005
                     .TrnDate = mDate
                     .VoucherTakenFrom = ModuleTypesEnum.DepositModule
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .TrnProcessType = TransProcessEnum.PouchedTransaction 'for cash total
 
                     ' If the debit insert fails, the method returns at once, so the credit leg is
@@ -543,7 +543,7 @@ Public Class bAcTypeTransfer
                     .TrnType = TransactionTypeEnum.Transfer 'U3-6-2005
                     .TrnDate = mDate
                     .VoucherTakenFrom = ModuleTypesEnum.DepositModule
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .TrnProcessType = TransProcessEnum.PouchedTransaction 'for cash total
 
                     ' By the time this check runs, the debit leg is already inserted and the

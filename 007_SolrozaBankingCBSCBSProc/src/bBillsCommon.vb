@@ -143,7 +143,7 @@ Partial Public Class bBillsCommon
                 If .AcNo > 0 Then
                     If .gBaseType(.AcNo) = EnumClass.BaseTypeEnum.LoanAccounts Then
                         .VoucherType = EnumClass.VoucherTypesEnum.LoanRepayment
-                        If .TrnType = EnumClass.TransactionTypeEnum.LoanCharges Then .VoucherType = EnumClass.VoucherTypesEnum.LoanCharges
+                        If .TrnType = EnumClass.TransactionTypeEnum.LoanCharges Then .VoucherType = EnumClass.VoucherTypesEnum.LoanChargesVoucher
                     End If
                 End If
                 If TDBatchNo <> 0 Then .TDBatchNumber = TDBatchNo 'for interest calculation on all accounts in one shot

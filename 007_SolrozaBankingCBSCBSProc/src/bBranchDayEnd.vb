@@ -530,7 +530,7 @@ Public Class bBranchDayEnd
                 .Status = TransStatusEnum.Authorised
                 .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.OtherTransactions
-                .VoucherType = VoucherTypesEnum.Cash_Voucher
+                .VoucherType = VoucherTypesEnum.CashVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_PL_Init_HO_Branch
                 .SystemGenerated = 1
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -580,7 +580,7 @@ Public Class bBranchDayEnd
                 .Status = TransStatusEnum.Authorised
                 .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.OtherTransactions
-                .VoucherType = VoucherTypesEnum.Cash_Voucher
+                .VoucherType = VoucherTypesEnum.CashVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEnd_Draft_GL_Init_HO_Branch
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .AcNo = pdblHOGLAc

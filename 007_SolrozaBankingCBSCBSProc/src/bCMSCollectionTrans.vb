@@ -1016,7 +1016,7 @@ Public Class bCMSCollectionTrans
                         .LedgerNumber = .Accounts.Ledger
                         .VoucherNumber = 1
                         .VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
-                        .VoucherType = VoucherTypesEnum.Saving
+                        .VoucherType = VoucherTypesEnum.Savings
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
                         .SystemGenerated = SystemGeneratedEnum.SystemGenerated
@@ -1093,7 +1093,7 @@ Public Class bCMSCollectionTrans
                     .OperatorID = R("Opr")
 
                     .MyTrnOption = BookingClgTrnOption.CMSTrn
-                    .VoucherType = VoucherTypesEnum.Saving
+                    .VoucherType = VoucherTypesEnum.Savings
                     .VoucherTakenFrom = ModuleTypesEnum.ClamasTransactions
                     .Authorised = 1
                     .AuthorisationNode = pAuthoNode
@@ -1186,7 +1186,7 @@ Public Class bCMSCollectionTrans
                         .LedgerNumber = .Accounts.Ledger
                         .VoucherNumber = 1
                         .VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
-                        .VoucherType = VoucherTypesEnum.Saving
+                        .VoucherType = VoucherTypesEnum.Savings
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
                         .SystemGenerated = SystemGeneratedEnum.SystemGenerated
@@ -1215,7 +1215,7 @@ Public Class bCMSCollectionTrans
                         .LedgerNumber = .Accounts.Ledger
                         .VoucherNumber = 1
                         .VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
-                        .VoucherType = VoucherTypesEnum.Saving
+                        .VoucherType = VoucherTypesEnum.Savings
                         .TrnProcessType = TransProcessEnum.CashierMovement
                         .DepositNumber = 0
                         .SystemGenerated = SystemGeneratedEnum.SystemGenerated

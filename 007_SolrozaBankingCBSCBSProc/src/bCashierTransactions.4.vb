@@ -86,7 +86,7 @@ Partial Public Class bCashierTransactions
                                 .ServiceTaxVoucherInfo = ""
                                 .TrnType = TransactionTypeEnum.CASH
                                 .VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
-                                .VoucherType = VoucherTypesEnum.CASH
+                                .VoucherType = VoucherTypesEnum.CashVoucher
                                 .BranchCode = mvarBranchCode
                                 .OperatorID = mvarCashierID
                                 .Supervisor = mvarCashierID
@@ -122,14 +122,14 @@ Partial Public Class bCashierTransactions
                                                                                         TransactionNatureEnum.Credit, TransactionTypeEnum.CASH, _
                                                                                         currAmount, intScrollID, intBatchNo, mvarEntryNode, _
                                                                                         mvarCashierID, mvarCurrencyCode, _
-                                                                                        VoucherTypesEnum.CASH, ModuleTypesEnum.CASHIERMODULE)
+                                                                                        VoucherTypesEnum.CashVoucher, ModuleTypesEnum.CASHIERMODULE)
                                 End If
                             End If
                         End If
 
                         ' Remittance commission is generated only for money transfer and traveller
                         ' cheque vouchers with a positive commission.
-                        If MyDailyTrn.VoucherType = VoucherTypesEnum.MONEY_TRANSFER Or MyDailyTrn.VoucherType = VoucherTypesEnum.TRAVELLER_CHEQUE Then
+                        If MyDailyTrn.VoucherType = VoucherTypesEnum.MONEY_TRANSFER Or MyDailyTrn.VoucherType = VoucherTypesEnum.TravellersCheque Then
                             If MyDailyTrn.RemitDetails.Commission > 0 Then
                                 MyDailyTrn.GenerateComm_ExchgVch(mvarAcNo, CType(MyDailyTrn.VoucherType, Short), MyDailyTrn.RemitDetails.Commission, TransactionTypeEnum.CASH, intDailyAuto, MyDailyTrn.RemitDetails.CommPattern, MyDailyTrn.RemitDetails.CommSubPattern, mvarAmount, mvarAcNo)
                             End If
@@ -328,7 +328,7 @@ Partial Public Class bCashierTransactions
                                     .CrDr = TransactionNatureEnum.TrDr
                                 End If
 
-                                .VoucherType = VoucherTypesEnum.CASH
+                                .VoucherType = VoucherTypesEnum.CashVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.CASHIERMODULE
                                 .TrnType = 3
                                 ' Teller-to-head-cashier movements flagged by blnFromTellerToHC
@@ -415,7 +415,7 @@ Partial Public Class bCashierTransactions
                                         .AcNo = CogAcno
                                         .Amount = Amount
                                         .Particulars = "Head Cashier Receive Entry Against Teller A/c# " & TellerGlAcno
-                                        .VoucherType = VoucherTypesEnum.CASH
+                                        .VoucherType = VoucherTypesEnum.CashVoucher
                                         .VoucherTakenFrom = ModuleTypesEnum.CASHIERMODULE
                                         .TrnType = 3
                                         .CrDr = TransactionNatureEnum.TrCr
@@ -537,7 +537,7 @@ Partial Public Class bCashierTransactions
                                 .VoucherType = VoucherTypesEnum.COLLECTION_AGENT_COMMISSION
                                 .DepositNumber = objMultipleCash.Item(i).MDepNo
                             Else
-                                .VoucherType = VoucherTypesEnum.CASH
+                                .VoucherType = VoucherTypesEnum.CashVoucher
                             End If
 
                             .VoucherTakenFrom = ModuleTypesEnum.CASHIERMODULE
@@ -664,7 +664,7 @@ Partial Public Class bCashierTransactions
                             If OptionId = 15 Then .CrDr = TransactionNatureEnum.Debit
                             .TrnType = TransactionTypeEnum.CASH
                             .Amount = mvarAmount
-                            .VoucherType = VoucherTypesEnum.CASH
+                            .VoucherType = VoucherTypesEnum.CashVoucher
                             .VoucherTakenFrom = ModuleTypesEnum.CASHIERMODULE
                             .CurrencyCode = mvarCurrencyCode
                             .CurrencyAmount = mvarCurrencyAmount
@@ -889,7 +889,7 @@ Partial Public Class bCashierTransactions
                         End If
                         .TrnType = TransactionTypeEnum.CASH
                         .Amount = mvarAmount
-                        .VoucherType = VoucherTypesEnum.CASH
+                        .VoucherType = VoucherTypesEnum.CashVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.CASHIERMODULE
                         .CurrencyCode = mvarCurrencyCode
                         .CurrencyAmount = mvarCurrencyAmount

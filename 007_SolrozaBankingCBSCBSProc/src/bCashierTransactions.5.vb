@@ -240,7 +240,7 @@ Partial Public Class bCashierTransactions
                 .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .TrnType = Enums.EnumClass.TransTypesEnum.Utility_Charges
                 .Particulars = "Utility Charges Voucher Against Trans# " & pAuto
-                .VoucherType = VoucherTypesEnum.Others
+                .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                 .TrnProcessType = TransProcessEnum.Operational
                 .Authorised = AuthorisedEnum.UnAuthorised
                 .DenominationFlag = DenominationFlagEnum.NotMatched

@@ -242,7 +242,7 @@ Partial Public Class bChargeCalc
                                         ' Cash) Or Other Or Agent Or (Refund_Debit And TrnType
                                         ' 15). The Other and Agent terms pass whatever CrDr is,
                                         ' within the CrDr >= 4 range already required above.
-                                        If objDaily.CrDr = TransactionNatureEnum.Debit And objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.Cash Or objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.Other Or objDaily.VoucherTakenFrom = ModuleTypesEnum.Agent Or (objDaily.CrDr = TransactionNatureEnum.Refund_Debit And objDaily.TrnType = 15) Then
+                                        If objDaily.CrDr = TransactionNatureEnum.Debit And objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.CashVoucher Or objDaily.VoucherType = Enums.EnumClass.VoucherTypesEnum.OTHERSVOUCHER Or objDaily.VoucherTakenFrom = ModuleTypesEnum.Agent Or (objDaily.CrDr = TransactionNatureEnum.Refund_Debit And objDaily.TrnType = 15) Then
                                         Else
                                             objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0342") & "|"
                                             Return False
@@ -341,7 +341,7 @@ Partial Public Class bChargeCalc
                                 objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0127") & "|"
                                 Return False
                             End If
-                        Case Enums.EnumClass.VoucherTypesEnum.CR_Clearing, Enums.EnumClass.VoucherTypesEnum.DR_Clearing
+                        Case Enums.EnumClass.VoucherTypesEnum.ClearingCredit, Enums.EnumClass.VoucherTypesEnum.ClearingDebit
                             If dtAcDetails.Rows(0).Item("BaseType") = BaseTypeEnum.Term_Deposits Then
                                 objDaily.ErrorStr = objDaily.ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0102") & "|"
                                 Return False

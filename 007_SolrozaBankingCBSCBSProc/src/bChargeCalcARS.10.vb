@@ -31,7 +31,7 @@ Partial Public Class bChargeCalcARS
                 If lnBaseTypeAndRA = BaseTypeEnum.btReceivableAsset Then
                     .VoucherType = RAVoucherEnum.rvAccountReceivable
                 Else
-                    .VoucherType = VoucherTypesEnum.vtTransfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                 End If
                 .VoucherTakenFrom = ModuleTypesEnum.mtCharges
                 .TrnDate = ApplyDate
@@ -57,7 +57,7 @@ Partial Public Class bChargeCalcARS
                     .ServiceTaxVoucherInfo = sServiceTaxVoucherInfo & ""
                 End If
                 blnVchrSuccess = False
-                If .VoucherType = VoucherTypesEnum.vtTransfer Then
+                If .VoucherType = VoucherTypesEnum.TransferVoucher Then
                     ' The passing level is looked up from the supervisor only while mPassingLevel
                     ' holds -1, and is then reused for every later transfer voucher this object
                     ' posts.

@@ -375,7 +375,7 @@ Partial Public Class bChargeCalcARS
                     ' For cash, credit and debit natures, clearing vouchers are allowed only
                     ' on sundry-creditor accounts, and NEFT is refused on them.
                     Select Case objDaily.VoucherType
-                        Case VoucherTypesEnum.Clearing
+                        Case VoucherTypesEnum.ClearingVoucher
                             If lDt.Rows(0).Item("BaseType") <> BaseTypeEnum.SundryCreditors Then
                                 objDaily.ErrorStr = objDaily.ErrorStr & (GetBusinessMessage(BusinessResource.TransResource, "Trn0127") & "|")
                                 IsValidForChargesNew = False

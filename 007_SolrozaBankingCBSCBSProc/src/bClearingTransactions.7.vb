@@ -293,7 +293,7 @@ Partial Public Class bClearingTransactions
                         ' or RD instalments.
                         If VoucherType = VoucherTypesEnum.Clg_Transfer Or _
                            VoucherType = VoucherTypesEnum.ClgDisb Or _
-                          VoucherType = VoucherTypesEnum.RDInstl Then
+                          VoucherType = VoucherTypesEnum.RDInstallment Then
 
                         Else
                             flgRetVal = DailyInsForPartyDrChgAmt_Return(dblTempBCCPrtAmt)
@@ -307,7 +307,7 @@ Partial Public Class bClearingTransactions
                             flgRetVal = MarkUsedAmountInDisbSchd(2)
                         End If
 
-                        If VoucherType = VoucherTypesEnum.RDInstl Then
+                        If VoucherType = VoucherTypesEnum.RDInstallment Then
                             flgRetVal = ReverseRDInstlEffects()
                         End If
 
@@ -474,7 +474,7 @@ Partial Public Class bClearingTransactions
                     ' All other types keep the original type.
                     If VoucherType = VoucherTypesEnum.LoanClgAchq Then
                         .VoucherType = VoucherTypesEnum.LoanClgReversal
-                    ElseIf VoucherType = VoucherTypesEnum.RDInstl Then
+                    ElseIf VoucherType = VoucherTypesEnum.RDInstallment Then
                         .VoucherType = VoucherTypesEnum.RDInstlReversal
                     End If
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingReturn

@@ -80,7 +80,7 @@ Partial Public Class bClearingTransactions
                     If lgChgsAc > 0 Then
                         .AcNo = lgChgsAc
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
-                        .VoucherType = VoucherTypesEnum.Payment
+                        .VoucherType = VoucherTypesEnum.PaymentVoucher
                         .EntryTime = Now
                         .AuthorisationTime = Now
                         .Particulars = "Booking Clg Return Chgs,A/c:" & lgAcNo & ",Clg Tp:" & GetClearingTypeDescr(Me.ClgType)
@@ -151,7 +151,7 @@ Partial Public Class bClearingTransactions
                 .BranchCode = Me.BranchCode
                 .AcNo = lngClgAcc
                 .Amount = crTotalRtnClgAmt
-                .VoucherType = VoucherTypesEnum.Payment
+                .VoucherType = VoucherTypesEnum.PaymentVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                 .TrnType = TransactionTypesEnum.GeneralLedgerTrn
                 .CrDr = TransactionNatureEnum.GLCredit
@@ -202,7 +202,7 @@ Partial Public Class bClearingTransactions
             .BranchCode = Me.BranchCode
             .AcNo = vPLChargesAc
             .Amount = crTotalRtnChgAmt
-            .VoucherType = VoucherTypesEnum.Payment
+            .VoucherType = VoucherTypesEnum.PaymentVoucher
             .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
             .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
             .CrDr = TransactionNatureEnum.PLCr

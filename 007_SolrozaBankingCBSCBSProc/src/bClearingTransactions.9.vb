@@ -497,7 +497,7 @@ Partial Public Class bClearingTransactions
                 BankCode = varValdData(4)
                 ClgBranch = varValdData(5)
                 drawername = varValdData(6)
-                VoucherType = (VoucherTypesEnum.Clearing_Credit)
+                VoucherType = (VoucherTypesEnum.ClearingCredit)
                 VoucherTakenFrom = ModuleTypesEnum.CashModule
                 OperatorID = iSpr
                 ' The same user is recorded as both operator and supervisor, and the entry is

@@ -1285,7 +1285,7 @@ Public Class bDailyDepositTransaction
 					.TrnType = TransactionTypesEnum.InterBranch
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-					.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+					.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 
 					.Amount = pAmount
 					If .CrDr = TransactionNatureEnum.CashCredit Then
@@ -1335,7 +1335,7 @@ Public Class bDailyDepositTransaction
 				.TrnType = TransactionTypesEnum.InterBranch
 				.TrnDate = pTrnDate
 				.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-				.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+				.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 				.Amount = pAmount
 				.Particulars = "TDS on Daily Deposit Comm @ " & pTDSMargin & " On " & pAmount
 				.Authorised = 1
@@ -2252,7 +2252,7 @@ Public Class bDailyDepositTransaction
 					.TrnType = 15
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-					.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+					.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 					.Amount = pCurReverseCommAmt
 					.Particulars = "Commission Reversal from Agent : " & mDayAgent.AgentName & " Deposit A/c. = " & pAcNo
 					.Authorised = 1
@@ -2280,7 +2280,7 @@ Public Class bDailyDepositTransaction
 						.TrnType = 15
 						.TrnDate = pTrnDate
 						.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-						.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+						.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 						.Amount = pCurReverseCommAmt
 						.Particulars = "Commission Reversed - Premature Withdrawal for Deposit A/c. = " & pAcNo
 						.Authorised = 1
@@ -2771,7 +2771,7 @@ Public Class bDailyDepositTransaction
 					.TrnType = TransactionTypesEnum.InterBranch
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-					.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+					.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 
 					.Amount = pLienAmount + pComm1Amt + pComm2Amt
 					If .CrDr = TransactionNatureEnum.CashCredit Then
@@ -2796,7 +2796,7 @@ Public Class bDailyDepositTransaction
 								.TrnType = TransactionTypesEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-								.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+								.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 								.Amount = pLienAmount
 								If .CrDr = TransactionNatureEnum.CashCredit Then
 									.Particulars = "Commission on Daily Deposit Received For Lien a/cs"
@@ -2821,7 +2821,7 @@ Public Class bDailyDepositTransaction
 								.TrnType = TransactionTypesEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-								.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+								.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 								.Amount = pComm1Amt
 								If .CrDr = TransactionNatureEnum.CashCredit Then
 									' pSlab1 is the boundary between the two installment-amount
@@ -2847,7 +2847,7 @@ Public Class bDailyDepositTransaction
 								.TrnType = TransactionTypesEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
-								.VoucherType = VoucherTypesEnum.Vchr_Journal_Credit
+								.VoucherType = VoucherTypesEnum.JournalVoucherCredit
 								.Amount = pComm2Amt
 								If .CrDr = TransactionNatureEnum.CashCredit Then
 									.Particulars = "Commission on Daily Deposit Received For Inst. Amount Above " & pSlab1.ToString("0.00")

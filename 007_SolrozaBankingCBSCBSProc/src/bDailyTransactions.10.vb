@@ -244,7 +244,7 @@ Partial Public Class bDailyTransactions
                         End If
                     End If
                 ' Loan debit vouchers are always refused on the credit side.
-                Case VoucherTypesEnum.LoanDisbursement, VoucherTypesEnum.LoanPenalDebit, VoucherTypesEnum.LoanInterestDebit, VoucherTypesEnum.LoanChargesDebit, VoucherTypesEnum.LoanClosureDebit
+                Case VoucherTypesEnum.LoanDisbursementVoucher, VoucherTypesEnum.LoanPenalDebit, VoucherTypesEnum.LoanInterestDebit, VoucherTypesEnum.LoanChargesDebit, VoucherTypesEnum.LoanClosureDebit
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0104") & "|"
                     IsValidCredits = False
                     Exit Function
@@ -259,7 +259,7 @@ Partial Public Class bDailyTransactions
                         IsValidCredits = False
                         Exit Function
                     End If
-                Case VoucherTypesEnum.PPFDeposit, VoucherTypesEnum.PPFTransfer, VoucherTypesEnum.PPFWithdrawal
+                Case VoucherTypesEnum.PPFDeposit, VoucherTypesEnum.PPFDepositTransfer, VoucherTypesEnum.PPFDepositWithdrawal
                     IsValidCredits = IsValidPPF()
                 Case VoucherTypesEnum.TppTransfer
                     IsValidCredits = IsValidForTPPTrn()
@@ -311,7 +311,7 @@ Partial Public Class bDailyTransactions
             ' The PAN threshold is inclusive. If MaxPANAmtForCashDeposit is 50000, a cash credit
             ' of exactly 50000 needs a PAN. If it is left at 0, every cash credit meets the
             ' threshold.
-            If (CrDr = EnumClass.TransactionNatureEnum.Credit) And (VoucherType = VoucherTypesEnum.ReceiptVoucher OrElse VoucherType = VoucherTypesEnum.TransactionCash) And (TrnProcessType = TransProcessEnum.Add OrElse TrnProcessType = TransProcessEnum.Authorisation) Then
+            If (CrDr = EnumClass.TransactionNatureEnum.Credit) And (VoucherType = VoucherTypesEnum.ReceiptVoucher OrElse VoucherType = VoucherTypesEnum.CashTransaction) And (TrnProcessType = TransProcessEnum.Add OrElse TrnProcessType = TransProcessEnum.Authorisation) Then
                 If myAccount.BaseType <> BaseTypeEnum.GLAc3 Then
                     If IsPANNoReqd Then
                         If Amount >= MaxPANAmtForCashDeposit Then

@@ -21,7 +21,7 @@ Partial Public Class bDailyTransactions
                                 Or Me.VoucherType = VoucherTypesEnum.ContraVoucher _
                                 Or Me.VoucherType = VoucherTypesEnum.JournalVoucher _
                                 Or Me.VoucherType = VoucherTypesEnum.FundTransferDr _
-                                Or Me.VoucherType = VoucherTypesEnum.PostageCharges)
+                                Or Me.VoucherType = VoucherTypesEnum.PostageChargesEntry)
                     ' A reversal marks the cheque only in an urban bank. The flag is an Integer,
                     ' so the Or on the next line treats either condition as true.
                     If Me.VoucherType = VoucherTypesEnum.Reversal And _BankNature = BankNatureEnum.Urban Then intTransReversal = 1 Else intTransReversal = 0

@@ -292,7 +292,7 @@ valid_233:
                     objTrnCrossCurrency.RejectEntry(mvarBranchCode, mvarTrnDate, mvarAuto)
                     objTrnCrossCurrency = Nothing
                 End If
-                If Me.VoucherType = VoucherTypesEnum.trncustpistran Then
+                If Me.VoucherType = VoucherTypesEnum.vCustPIS Then
                     objCustPISTrn = New bCustPISTransaction
                     objCustPISTrn.Reject(Me.BranchCode, Me.TrnDate, Me.TrnAuto, lSupervisor, lAuthorisationNode, System.DateTime.Now)
                     objCustPISTrn = Nothing
@@ -514,16 +514,16 @@ ExitFunction:
             mvarRefBranchName = ""
             lResult = True
             'IF LONG TERM OR PAY ORDER OR DD OR FCCB
-            If (Me.VoucherType = VoucherTypesEnum.trnfccb Or Me.VoucherType = VoucherTypesEnum.trnlongterm Or Me.VoucherType = VoucherTypesEnum.trnpayorder Or Me.VoucherType = VoucherTypesEnum.trnlragdr Or VoucherType = VoucherTypesEnum.trndd) Then
+            If (Me.VoucherType = VoucherTypesEnum.trnfccb Or Me.VoucherType = VoucherTypesEnum.trnlongterm Or Me.VoucherType = VoucherTypesEnum.PayOrder Or Me.VoucherType = VoucherTypesEnum.trnlragdr Or VoucherType = VoucherTypesEnum.DemandDraft) Then
                 With RemitDetails
                     lResult = .GetRecord(TransactionCode, TrnDate, TrnAuto)
                     lngResult = lResult
                     If lResult = False Then GoTo 10
-                    If (mvarVoucherType = VoucherTypesEnum.trnlongterm Or mvarVoucherType = VoucherTypesEnum.trndd Or mvarVoucherType = VoucherTypesEnum.trnlragdr) Then
+                    If (mvarVoucherType = VoucherTypesEnum.trnlongterm Or mvarVoucherType = VoucherTypesEnum.DemandDraft Or mvarVoucherType = VoucherTypesEnum.trnlragdr) Then
                         FillAutho1and2Name()
                         FillDraftRelatedProperties()
                         mvarRefBranchName = gBranchName(.RemBranchCode)
-                    ElseIf (mvarVoucherType = VoucherTypesEnum.trnpayorder) Then
+                    ElseIf (mvarVoucherType = VoucherTypesEnum.PayOrder) Then
                         FillAutho1and2Name()
                         FillBCPORelatedProperties()
                     End If
@@ -531,7 +531,7 @@ ExitFunction:
             End If
             ' This runs after the remittance load because debit-side pay orders are found by
             ' RemitDetails.InstrumentNumber. A failed remittance load jumps past it.
-            If Me.VoucherType = VoucherTypesEnum.trnpayorder Then
+            If Me.VoucherType = VoucherTypesEnum.PayOrder Then
                 With PayOrderDetails
                     ' Natures ordered below Withdrawal are looked up by this transaction's own
                     ' number. The rest are looked up by account, cheque date and instrument

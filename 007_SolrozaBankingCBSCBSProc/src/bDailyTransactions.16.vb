@@ -227,7 +227,7 @@ Partial Public Class bDailyTransactions
 
 			' A credit voucher from module 1039 adds the amount to the account's charges and
 			' stamps the charge date. It is skipped for Others and Deposits base types.
-			If mvarVoucherType = VoucherTypesEnum.Credit Then
+			If mvarVoucherType = VoucherTypesEnum.CreditVoucher Then
 				If mvarVoucherTakenFrom = 1039 Then
 					If myAccount.BaseType <> BaseTypeEnum.OtherAccount Then
 						If myAccount.BaseType <> BaseTypeEnum.Deposit Then

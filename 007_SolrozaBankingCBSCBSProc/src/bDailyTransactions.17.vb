@@ -298,7 +298,7 @@ Partial Public Class bDailyTransactions
             ' These values are set before any check because IsValidAccount and IsValidDebits read
             ' them. They are reset at the end only on success, so an early exit leaves them in
             ' place.
-            VoucherType = VoucherTypesEnum.Deposit 'its required in checking validity of entered ac no is in BaseType
+            VoucherType = VoucherTypesEnum.Deposit_Voucher 'its required in checking validity of entered ac no is in BaseType
             'Its Compulary...used in finding BaseFlag
             VoucherTakenFrom = ModuleTypesEnum.Ledger
             'Transaction Nature Must have to set in object..
@@ -439,7 +439,7 @@ Partial Public Class bDailyTransactions
                     EntryNode = .Item(bTmpByte).MEntryNode
 
                     CrDr = TransactionNatureEnum.Debit
-                    VoucherType = VoucherTypesEnum.Deposit 'If CrDr=Dr them DrwCd should be equal to 18
+                    VoucherType = VoucherTypesEnum.Deposit_Voucher 'If CrDr=Dr them DrwCd should be equal to 18
                     'Its Compulary...used in finding BaseFlag
                     VoucherTakenFrom = ModuleTypesEnum.Ledger
                     If bTmpByte = 1 Then

@@ -162,7 +162,7 @@ Partial Public Class bDailyTransactions
                     If ExcessInterest <> 0 Then
                         .ExInterest = ExcessInterest - TaxAmount
                     End If
-                ElseIf TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PreMatureWithdraw Then
+                ElseIf TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PrematureWithdrawal Then
                     If .IsPreMature Then
                         .TaxAmount = TaxAmount
                     End If
@@ -287,7 +287,7 @@ Partial Public Class bDailyTransactions
                             .InterestDebitToPL = 0
                         End If
                     End If
-                ElseIf TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PreMatureWithdraw Then
+                ElseIf TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PrematureWithdrawal Then
                     mvarTaxAmount = TaxAmount
                     ' For a matured withdrawal the excess interest is reduced by tax only when the
                     ' tax is nonzero and smaller. Example: ExInterest 300, tax 40 gives 260; a tax
@@ -311,7 +311,7 @@ Partial Public Class bDailyTransactions
                 ' Example for a closure: NetPayable 10000 + excess 300 - tax 40 = 10260.
                 If TmpTranType = VoucherTypesEnum.ADepWithCombWDV And .IsMatured Then
                     mTotalAmount = .NetDepositPayableAmt + ExcessInterest - TaxAmount
-                ElseIf TmpTranType = VoucherTypesEnum.PreMatureWithdraw And .IsMatured Then
+                ElseIf TmpTranType = VoucherTypesEnum.PrematureWithdrawal And .IsMatured Then
                     mTotalAmount = .NetDepositPayableAmt + ExcessInterest - TaxAmount
                 ElseIf TmpTranType = VoucherTypesEnum.CloseDeposit Then
                     mTotalAmount = .NetPayable + ExcessInterest - TaxAmount
@@ -376,7 +376,7 @@ Partial Public Class bDailyTransactions
                             ' and the original amount lie within the renewal amount.
                             If mvarAmountDebitCredit > 0 And mvarAmountDebitCredit <= RenewAmountFromDeposit And decTmpAmount <= RenewAmountFromDeposit Then
                                 mvarAmount = mvarAmountDebitCredit
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0278"), CStr(mvarAmountDebitCredit))
                                 ' Mode 1 posts as a renewal debit under the renew token. Any other
                                 ' mode posts as a plain transfer debit of type 3.
@@ -409,11 +409,11 @@ Partial Public Class bDailyTransactions
                                         If gBaseType(mvarAcNo) = 5 Then
                                             mvarVoucherType = VoucherTypesEnum.JVNOCR
                                         Else
-                                            mvarVoucherType = VoucherTypesEnum.CashDep
+                                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                                         End If
 
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     ElseIf RemainAmtPayMode = 3 Then
                                         SavedAcNo = AcNo
                                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0279"), CStr(mvarAmountDebitCredit))
@@ -438,7 +438,7 @@ Partial Public Class bDailyTransactions
                                         If mvarAmount <> 0 Then
                                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                         ' AcNo is put back because the remittance entry pointed
                                         ' the current voucher at the remittance account.
                                         AcNo = SavedAcNo
@@ -454,7 +454,7 @@ Partial Public Class bDailyTransactions
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0278"), CStr(mvarAmountDebitCredit))
                                 mvarCrDr = tmpCrDr
                                 mvarTrnType = tmpTranCode
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
 
                                 If mvarAmount <> TmpMainAmt Then
                                     mvarCurrencyAmount = mvarCurrencyAmount - ((TmpMainAmt - mvarAmount) * mvarCurrencyRate)
@@ -479,10 +479,10 @@ Partial Public Class bDailyTransactions
                                         If gBaseType(mvarAcNo) = 5 Then
                                             mvarVoucherType = VoucherTypesEnum.JVNOCR
                                         Else
-                                            mvarVoucherType = VoucherTypesEnum.CashDep
+                                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                                         End If
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     ElseIf RemainAmtPayMode = 3 Then
                                         SavedAcNo = AcNo
                                         mvarAcNo = dblCompoundAmount
@@ -503,7 +503,7 @@ Partial Public Class bDailyTransactions
                                         If mvarAmount <> 0 Then
                                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                         End If
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                         AcNo = SavedAcNo
                                     End If
                                 End If
@@ -517,7 +517,7 @@ Partial Public Class bDailyTransactions
                                 mvarAcNo = TmpAcNo
                                 mvarCrDr = TransactionNatureEnum.Debit
                                 mvarTrnType = tmpTranCode
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
                         End If
@@ -526,7 +526,7 @@ Partial Public Class bDailyTransactions
                         ' debit/credit amount before any extra entries are added.
                         mvarAmount = mvarAmountDebitCredit
                         blnIsProvPostedForDeposit = False
-                        If TmpTranType = VoucherTypesEnum.BulkDepWithCombine Or TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PreMatureWithdraw Then
+                        If TmpTranType = VoucherTypesEnum.BulkDepWithCombine Or TmpTranType = VoucherTypesEnum.ADepWithCombWDV Or TmpTranType = VoucherTypesEnum.PrematureWithdrawal Then
                             blnIsProvPostedForDeposit = .IsPreMature
                             If blnIsProvPostedForDeposit Then
 
@@ -597,7 +597,7 @@ Partial Public Class bDailyTransactions
                         ' when that is positive, else the full penalty. Example: penalty 150,
                         ' debit to account 100 gives 50. CoopSanchayanPatra credits the full
                         ' penalty.
-                        If TmpTranType = VoucherTypesEnum.PreMatureWithdraw And mPenalInttoPay <> 0 Then
+                        If TmpTranType = VoucherTypesEnum.PrematureWithdrawal And mPenalInttoPay <> 0 Then
                             mvarAcNo = TmpAcNo
                             mvarDepositNumber = TmpDepNo
                             If mPenalInttoPay - mvarAmountDebitToAccount <= 0 Then
@@ -707,7 +707,7 @@ Partial Public Class bDailyTransactions
                         mvarAmount = RenewAmountFromBal
                         mvarCrDr = TransactionNatureEnum.Debit
                         mvarTrnType = 3
-                        mvarVoucherType = VoucherTypesEnum.CashDep
+                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                         If mutualFundInterestPayableAc = 0 Then
                             mvarAcNo = mpremcipal
                         Else
@@ -722,7 +722,7 @@ Partial Public Class bDailyTransactions
                                 mvarCrDr = TransactionNatureEnum.Debit
                                 mvarTrnType = 26
                                 mvarAcNo = TmpAcNo
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0284")
                                 insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
@@ -748,7 +748,7 @@ Partial Public Class bDailyTransactions
                         End If
 
                         If mvarAmount <> 0 Then
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
 
                             If RemainAmtPayMode = 1 Then
                                 mvarCrDr = TransactionNatureEnum.DebitRenewal
@@ -781,11 +781,11 @@ Partial Public Class bDailyTransactions
                                     If gBaseType(mvarAcNo) = 5 Then
                                         mvarVoucherType = VoucherTypesEnum.JVNOCR
                                     Else
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     End If
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(TmpAcNo), CStr(TmpDepNo))
                                     insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 ElseIf RemainAmtPayMode = 3 Then
                                     SavedAcNo = AcNo
                                     mvarCrDr = TransactionNatureEnum.Credit
@@ -805,7 +805,7 @@ Partial Public Class bDailyTransactions
                                     If mvarAmount <> 0 Then
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     AcNo = SavedAcNo
                                 End If
                             End If
@@ -822,7 +822,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarTrnType = 26
                             mvarAcNo = TmpAcNo
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                             mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
@@ -851,7 +851,7 @@ Partial Public Class bDailyTransactions
                             Else
                                 mvarTrnType = 3
                             End If
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                             If mutualFundInterestPayableAc = 0 Then
                                 mvarAcNo = mpremcipal
                             Else
@@ -871,12 +871,12 @@ Partial Public Class bDailyTransactions
                                     If gBaseType(mvarAcNo) = 5 Then
                                         mvarVoucherType = VoucherTypesEnum.JVNOCR
                                     Else
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     End If
                                     mvarDepositNumber = 0
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0669"), CStr(TmpAcNo), CStr(TmpDepNo))
                                     insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 ElseIf RemainAmtPayMode = 3 Then
                                     SavedAcNo = AcNo
                                     mvarCrDr = TransactionNatureEnum.Credit
@@ -896,7 +896,7 @@ Partial Public Class bDailyTransactions
                                     If mvarAmount <> 0 Then
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     AcNo = SavedAcNo
                                 End If
                             End If
@@ -930,7 +930,7 @@ Partial Public Class bDailyTransactions
                                     mvarTrnType = 3
                                 End If
                                 mvarAcNo = TmpAcNo
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
                                 insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             End If
@@ -944,7 +944,7 @@ Partial Public Class bDailyTransactions
                                         mvarTrnType = 3
                                     End If
                                     mvarAcNo = TmpAcNo
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     mvarParticulars = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0287")
                                     insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 End If
@@ -1073,7 +1073,7 @@ Partial Public Class bDailyTransactions
                         mvarCrDr = TransactionNatureEnum.Credit
                         mvarAmount = mvarInterestCreditToAccount
                         mvarAuto = 0 'Auto Txn
-                        mvarVoucherType = VoucherTypesEnum.CashDep
+                        mvarVoucherType = VoucherTypesEnum.CashDeposit
 
                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         mvarVoucherType = TmpTranType
@@ -1120,7 +1120,7 @@ Partial Public Class bDailyTransactions
                             mvarAmount = mvarInterestDebitToAccount
                             If mvarAmount > 0 Then
                                 mvarAuto = 0 'Auto Txn
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 mvarVoucherType = TmpTranType
                                 GoTo Post_DebitToAccount
@@ -1129,7 +1129,7 @@ Partial Public Class bDailyTransactions
 
                         If mvarAmount > 0 Then
                             mvarAuto = 0 'Auto Txn
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarVoucherType = TmpTranType
                         End If
@@ -1146,7 +1146,7 @@ Partial Public Class bDailyTransactions
 
                             If mvarAmount > 0 Then
                                 mvarAuto = 0 'Auto Txn
-                                mvarVoucherType = VoucherTypesEnum.CashDep
+                                mvarVoucherType = VoucherTypesEnum.CashDeposit
 
                                 insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                 mvarVoucherType = TmpTranType
@@ -1162,7 +1162,7 @@ Post_DebitToAccount:
                         mvarAmount = mvarAmountDebitToAccount
                         If mvarAmount > 0 Then
                             mvarAuto = 0     'Auto Txn
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
 
                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             mvarVoucherType = TmpTranType
@@ -1514,14 +1514,14 @@ Post_DebitToAccount:
                                     If gBaseType(mvarAcNo) = 5 Then
                                         mvarVoucherType = VoucherTypesEnum.JVNOCR
                                     Else
-                                        mvarVoucherType = VoucherTypesEnum.CashDep
+                                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     End If
                                     'Ref, Deposit Ac. No. / Depo. No.- Excess IT Payment
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0292"), CStr(TmpAcNo))
                                     If mvarAmount <> 0 Then
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                 ElseIf RemainAmtPayMode = 3 Then 'Transaction against a TB A/c No
 
                                     SavedAcNo = AcNo
@@ -1547,7 +1547,7 @@ Post_DebitToAccount:
                                         End With
                                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                                     End If
-                                    mvarVoucherType = VoucherTypesEnum.CashDep
+                                    mvarVoucherType = VoucherTypesEnum.CashDeposit
                                     AcNo = SavedAcNo
                                 End If
                             End If
@@ -1721,7 +1721,7 @@ Post_DebitToAccount:
                         .Status = 9
                         .ClosingAmount = mTotalAmount
                         .ClosingDate = mvarTrnDate
-                    ElseIf TmpTranType = VoucherTypesEnum.PreMatureWithdraw Or TmpTranType = VoucherTypesEnum.BulkDepWithCombine Then
+                    ElseIf TmpTranType = VoucherTypesEnum.PrematureWithdrawal Or TmpTranType = VoucherTypesEnum.BulkDepWithCombine Then
                         .Status = 9
                         .ClosingAmount = mTotalAmount
                         .ClosingDate = mvarTrnDate
@@ -1745,7 +1745,7 @@ Post_DebitToAccount:
                 insertStat = .InsertUpdateRecord(DataUpdateEnum.Update)
             End With 'myAccount.DepositMaster
             mvarTokenID = ""
-            mvarVoucherType = VoucherTypesEnum.CashDep
+            mvarVoucherType = VoucherTypesEnum.CashDeposit
             mvarParticulars = CStr(mvarAcNo) & "/" & CStr(TmpDepNo)
 
             'insert overdue A/c ENTRIES
@@ -1759,7 +1759,7 @@ Post_DebitToAccount:
                         mvarAcType = CShort(Me(mvarAcNo))
                         mvarLedgerNumber = myAccount.Ledger
 
-                        mvarVoucherType = VoucherTypesEnum.CashDep
+                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                         mvarTokenID = ""
                         mvarAmount = mvarAmountDebitToOverDueAccount
                         mvarCrDr = tmpCrDr
@@ -1969,7 +1969,7 @@ Post_ExcessIntPayable:
                             mvarCrDr = TransactionNatureEnum.Credit
                             mvarAmount = mvarInterestProvisionCreditToPayable
                             mvarAuto = 0
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                             ' A provision credit to the payable GL is mirrored by a debit to the
                             ' deposit itself.
@@ -1983,7 +1983,7 @@ Post_ExcessIntPayable:
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarAmount = mvarInterestProvisionDebitToPayable
                             mvarAuto = 0
-                            mvarVoucherType = VoucherTypesEnum.CashDep
+                            mvarVoucherType = VoucherTypesEnum.CashDeposit
                             insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                         End If
                     End If
@@ -2003,7 +2003,7 @@ Post_ExcessIntPayable:
                         mvarAmount = mvarTaxAmount
                         mvarLedgerNumber = myAccount.Ledger
                         mvarAuto = 0
-                        mvarVoucherType = VoucherTypesEnum.CashDep
+                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                         insertStat = InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If
                 End If
@@ -2018,7 +2018,7 @@ Post_ExcessIntPayable:
                         mvarAcType = CShort(Me(mvarAcNo))
                         mvarTrnType = 3
                         mvarLedgerNumber = myAccount.Ledger
-                        mvarVoucherType = VoucherTypesEnum.CashDep
+                        mvarVoucherType = VoucherTypesEnum.CashDeposit
                         If mvarInterestCreditToPL <> 0 Then
                             ' For Nepal premature bulk withdrawals, the P&L credit goes to the
                             ' daily-deposit premature P&L account when one is configured.

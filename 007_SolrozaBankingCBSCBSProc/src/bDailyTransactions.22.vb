@@ -79,7 +79,7 @@ Partial Public Class bDailyTransactions
 
             ' CPCS vouchers are weighed by the bill's purchase amount rather than the voucher
             ' amount. A missing bill refuses the debit.
-            If mvarVoucherType = VoucherTypesEnum.CPCS Then
+            If mvarVoucherType = VoucherTypesEnum.CPCSTransaction Then
                 lBills = New bCPCSBills
                 If lBills.GetRecord(CPCSTrn.CPCSAuto) Then
                     TrnAmount = lBills.PurchaseAmount
@@ -467,7 +467,7 @@ Partial Public Class bDailyTransactions
             IsValidAutho1_2 = True
             ' Only transfer and HO transfer vouchers with nature up to Receipt are checked.
             ' Everything else is valid.
-            If mvarVoucherType = VoucherTypesEnum.TrfVoucher Or mvarVoucherType = VoucherTypesEnum.HOTrfVoucher Then
+            If mvarVoucherType = VoucherTypesEnum.TransferVoucher Or mvarVoucherType = VoucherTypesEnum.HOTrfVoucher Then
                 If mvarCrDr <= TransactionNatureEnum.Receipt Then
                     ' A signatory id of zero or less is not checked. A given signatory must exist
                     ' and belong to the voucher's branch.

@@ -191,7 +191,7 @@ Partial Public Class bDailyTransactions
 
             ' Returns True without loading anything for vouchers other than locker transactions.
             ' LockerDetails is then left as it was.
-            If VoucherType = VoucherTypesEnum.vtLockerTransaction Then
+            If VoucherType = VoucherTypesEnum.Locker Then
                 LockerDetails = New bTrnLocker
                 With LockerDetails
                     If .GetRecord(BranchCode, CDate(TrnDate), TrnAuto) = False Then
@@ -314,7 +314,7 @@ Partial Public Class bDailyTransactions
                 GenerateLockerPenalVoucher()
                 ' The next rent period starts the day after the current PeriodTo. A PeriodTo on
                 ' the 31st of a month gives the 1st of the following month.
-                UpdateLockerDetails = objDailyTransaction.UpdateLockerDetails(mvarBranchCode, VoucherTypesEnum.vtLockerTransaction, TransProcessEnum.tpProvision, mvarAuto, CDate(mvarTrnDate), LockerDetails.Acno, LockerDetails.LockerType, LockerDetails.LockerNumber, 1, mvarAmount, VB.DateAdd(DateInterval.Day, 1, LockerDetails.PeriodTo))
+                UpdateLockerDetails = objDailyTransaction.UpdateLockerDetails(mvarBranchCode, VoucherTypesEnum.Locker, TransProcessEnum.tpProvision, mvarAuto, CDate(mvarTrnDate), LockerDetails.Acno, LockerDetails.LockerType, LockerDetails.LockerNumber, 1, mvarAmount, VB.DateAdd(DateInterval.Day, 1, LockerDetails.PeriodTo))
                 AcNo = vAccountNumber
             End If
             If CType(mvarVoucherType, Integer) = 156 And TrnProcessType = TransProcessEnum.Authorisation Then

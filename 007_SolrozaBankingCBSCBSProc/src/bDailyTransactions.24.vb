@@ -371,7 +371,7 @@ Cleanup:
             Me.TrnProcessType = Enums.EnumClass.TransProcessEnum.SystemGeneratedTransaction
             Me.SystemGenerated = 1
             Me.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Accounting
-            Me.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+            Me.VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
 
             If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) = True Then
                 RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0361"), Me.TrnAuto, pInwdChgAmt)) 'Charges Reversal Voucher: & .TrnAuto & Amount: & pInwdChgAmt & generated successfully.')

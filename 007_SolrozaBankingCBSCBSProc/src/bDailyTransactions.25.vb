@@ -145,7 +145,7 @@ Partial Public Class bDailyTransactions
                     Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0368"), dblCrAcno, lgTakeFromAcill)
                     TrnProcessType = EnumClass.TransProcessEnum.CBSGenerated
                     SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
-                    VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                    VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                     VoucherTakenFrom = EnumClass.ModuleTypesEnum.FundsSweeping
                     OperatorID = lgOpr
                     Supervisor = lgOpr

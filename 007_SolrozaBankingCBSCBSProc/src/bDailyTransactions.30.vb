@@ -278,7 +278,7 @@ Partial Public Class bDailyTransactions
                             ' change.
                             AcNo = dblReturnAcno
                             CrDr = TransactionNatureEnum.TransferCredit
-                            VoucherType = VoucherTypesEnum.Transfer_Voucher
+                            VoucherType = VoucherTypesEnum.TransferVoucher
                             SystemGenerated = 1
                             TrnProcessType = TransProcessEnum.Normal
 
@@ -442,7 +442,7 @@ Partial Public Class bDailyTransactions
                 Me.AcNo = dblTDSAcno
                 Me.Amount = pTDSAmount
                 Me.Particulars = GetBusinessMessage(BusinessResource.TransResource, "Trn0413")
-                Me.VoucherType = VoucherTypesEnum.Transfer_Voucher
+                Me.VoucherType = VoucherTypesEnum.TransferVoucher
                 Me.VoucherTakenFrom = ModuleTypesEnum.OtherPayment
                 Me.TrnProcessType = TransProcessEnum.Cheque_Clearing
                 Me.Status = 0

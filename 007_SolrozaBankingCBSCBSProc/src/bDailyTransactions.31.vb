@@ -204,7 +204,7 @@ Partial Public Class bDailyTransactions
                         .UnMarkPaidDateInRepaySchd(AcNo, Amount, .InstalmentAmount)
                         objDisbSchd.ReverseUsedAmtInSchd(CLng(AcNo), CDate(TrnDate), Amount)
                      End If
-                     If VoucherType = Enums.EnumClass.VoucherTypesEnum.LoanDisbursement Then
+                     If VoucherType = Enums.EnumClass.VoucherTypesEnum.LoanDisbursementVoucher Then
                         .Principle = .Principle - Amount
                         ' Once the principal is fully reversed to zero, the last disbursement
                         ' date is cleared.
@@ -316,7 +316,7 @@ CleanUp:
                   End Select
                Case Enums.EnumClass.TransactionNatureEnum.CashDebit, Enums.EnumClass.TransactionNatureEnum.ClearingDebit, Enums.EnumClass.TransactionNatureEnum.TransferDebit
                   Select Case VoucherType
-                     Case Enums.EnumClass.VoucherTypesEnum.LoanDisbursement
+                     Case Enums.EnumClass.VoucherTypesEnum.LoanDisbursementVoucher
                         If Not IsDisbAmountAvail(CLng(AcNo), Amount) Then
                            ErrorStr += GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0220")
                            MarkForDeletion = False
@@ -329,7 +329,7 @@ CleanUp:
                         End If
                      ' Term and recurring deposit debits mark their own row, then every entry
                      ' in the same TD batch. The result reflects only the batch marking.
-                     Case Enums.EnumClass.VoucherTypesEnum.TDOpening, Enums.EnumClass.VoucherTypesEnum.TDRenewal, Enums.EnumClass.VoucherTypesEnum.TDInterestTransfer, Enums.EnumClass.VoucherTypesEnum.TDClosure, Enums.EnumClass.VoucherTypesEnum.RDClosure, Enums.EnumClass.VoucherTypesEnum.TDPrematureClosure
+                     Case Enums.EnumClass.VoucherTypesEnum.TDOpening, Enums.EnumClass.VoucherTypesEnum.Term_Deposit_Renewal, Enums.EnumClass.VoucherTypesEnum.TDInterestTransfer, Enums.EnumClass.VoucherTypesEnum.TDClosing, Enums.EnumClass.VoucherTypesEnum.RDClosure, Enums.EnumClass.VoucherTypesEnum.TDPrematureClosure
                         DeleteFlag = 1
                         FillRs()
                         blnRet = objDaily.InsertUpdateRecord(rsMain)
@@ -415,7 +415,7 @@ CleanUp:
          End If
          ' The tax entry is looked up by scroll, as a transfer in the TDS module with CrDr code
          ' 3.
-         dtTrn = objDaily.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, 3, Enums.EnumClass.VoucherTypesEnum.Transfer, Enums.EnumClass.ModuleTypesEnum.TDS)
+         dtTrn = objDaily.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, 3, Enums.EnumClass.VoucherTypesEnum.TransferVoucher, Enums.EnumClass.ModuleTypesEnum.TDS)
          If dtTrn IsNot Nothing AndAlso dtTrn.Rows.Count <> 0 Then
             intTaxAuto = CInt(dtTrn.Rows(0)("Auto"))
             If IsValidForOthPay(True) Then
@@ -441,7 +441,7 @@ CleanUp:
          End If
          ' Only credit societies have their bank-account leg in the same scroll adjusted.
          If _BankNature = Enums.EnumClass.BankNatureEnum.CreditSociety Then
-            dtTrn = objDaily.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, 3, Enums.EnumClass.VoucherTypesEnum.Transfer, Enums.EnumClass.ModuleTypesEnum.BankAccount)
+            dtTrn = objDaily.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, 3, Enums.EnumClass.VoucherTypesEnum.TransferVoucher, Enums.EnumClass.ModuleTypesEnum.BankAccount)
             If dtTrn IsNot Nothing AndAlso dtTrn.Rows.Count <> 0 Then
                intBankAuto = CInt(dtTrn.Rows(0)("Auto"))
                intDrAuto = TrnAuto

@@ -25,7 +25,7 @@ Partial Public Class bDailyTransactions
                 iScrollID = CInt(dtBalances.Rows(0)("ScrollID"))
             End If
             'Deleting Tax VchNo 
-            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.OtherPayment)
+            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.OtherPayment)
 
             ' With no other-payment cash debit in the scroll, the result is False. The
             ' withholding-tax step below still runs, and this flag only reports that no voucher
@@ -58,7 +58,7 @@ Partial Public Class bDailyTransactions
             ' minus the previous TDS amount. For example, an amount of 1000 with a TDS of 100
             ' selects the withholding-tax row with Amount 900.
             If _BankNature = EnumClass.BankNatureEnum.eBUDDHIST Then
-                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.Cash, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
+                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
                 If Not dtBalances Is Nothing AndAlso dtBalances.Rows.Count <> 0 Then
                     Dim oRows() As DataRow
                     ' Only the first row with an exactly equal amount is taken; if there is no
@@ -97,7 +97,7 @@ Partial Public Class bDailyTransactions
             ochqpaid = New bChequePaid
             ' Clearing vouchers mark the cheque in the loose cheque book. Every other voucher type
             ' marks it in the issued cheque book.
-            If Not VoucherType = EnumClass.VoucherTypesEnum.eclearing Then
+            If Not VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher Then
                 IsSuccess = ochqBook.ChequeStatusMarking(ChequeStatusEnum.Deleted, AcNo, ChequeNumber, ChequeAlpha)
             Else
                 IsSuccess = oLcb.ChequeStatusMarking(ChequeStatusEnum.Deleted, AcNo, ChequeNumber, ChequeAlpha)
@@ -118,7 +118,7 @@ Partial Public Class bDailyTransactions
             Dim blnResult As Boolean
             blnResult = True
             ' Only IBIT vouchers are checked; every other voucher type is valid for deletion.
-            If VoucherType = EnumClass.VoucherTypesEnum.eibit Then
+            If VoucherType = EnumClass.VoucherTypesEnum.vIBIT Then
                 'If trn is outward which has responded
                 If IBIT.RespondAuto > 0 Then
                     blnResult = False

@@ -454,7 +454,7 @@ Partial Public Class bDailyTransactions
         Try
             IsValidPPF = True
 
-            If (mvarVoucherType = EnumClass.VoucherTypesEnum.LoanSubInterestCollection) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFInterestPayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanRepayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFSubDeposit) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFWithdrawal) Or ((mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanDisbursment)) Then
+            If (mvarVoucherType = EnumClass.VoucherTypesEnum.LoanSubInterestCollection) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFInterestPayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanRepayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFSubDeposit) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFDepositWithdrawal) Or ((mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanDisbursment)) Then
                 If myAccount Is Nothing Then
                     myAccount = New bAccounts
                     ' The PPF account is loaded by account number only, with no deposit number.
@@ -518,7 +518,7 @@ Partial Public Class bDailyTransactions
                     End If
 
                     If CrDr >= EnumClass.TransactionNatureEnum.Cash Then
-                        If VoucherType = EnumClass.VoucherTypesEnum.PPFWithdrawal Then
+                        If VoucherType = EnumClass.VoucherTypesEnum.PPFDepositWithdrawal Then
                             ' A withdrawal equal to AvailableWithdrawal passes.
                             If mvarAmount > .PPFMaster.AvailableWithdrawal Then
                                 IsValidPPF = False

@@ -140,7 +140,7 @@ Partial Public Class bDailyTransactions
                             mvarParticulars = mvarParticulars & " + C"
                         End If
                         mvarParticulars = mvarParticulars & " Trn To Br:" & pAcHostBr
-                        mvarVoucherType = VoucherTypesEnum.JournalCreditTran
+                        mvarVoucherType = VoucherTypesEnum.JournalVoucherCredit
                         mvarVoucherTakenFrom = CType(pOrgVchTakenFrom, ModuleTypesEnum)
 
                         ' The contra takes the opposite side of the original. Cash and Credit
@@ -317,7 +317,7 @@ Partial Public Class bDailyTransactions
                         Else
                             mvarParticulars = mvarParticulars & " + C"
                         End If
-                        mvarVoucherType = VoucherTypesEnum.JournalCreditTran
+                        mvarVoucherType = VoucherTypesEnum.JournalVoucherCredit
                         mvarVoucherTakenFrom = CType(pOrgVchTakenFrom, ModuleTypesEnum)
 
                         If pintOrgCrDr = TransactionNatureEnum.Cash OrElse pintOrgCrDr = TransactionNatureEnum.Credit Then
@@ -507,7 +507,7 @@ Partial Public Class bDailyTransactions
                                         ' Commission is posted at the transaction branch, as
                                         ' WithConv for cash and debit originals and as Transfer
                                         ' otherwise.
-                                        Call GeneratePointerCommEntry(lngPtrCommAc, pTrnHostBr, CDate(mvarTrnDate), CType(pintOrgCrDr, TransactionNatureEnum), IIf(pintOrgCrDr = TransactionNatureEnum.Cash OrElse pintOrgCrDr = TransactionNatureEnum.Debit, TransactionTypeEnum.WithConv, TransactionTypeEnum.Transfer), mvarPtrCommission, plgScrollID, pTDBatchNo, pEntryNode, pOpr, mvarCurrencyCode, VoucherTypesEnum.JournalCreditTran, CType(pOrgVchTakenFrom, ModuleTypesEnum))
+                                        Call GeneratePointerCommEntry(lngPtrCommAc, pTrnHostBr, CDate(mvarTrnDate), CType(pintOrgCrDr, TransactionNatureEnum), IIf(pintOrgCrDr = TransactionNatureEnum.Cash OrElse pintOrgCrDr = TransactionNatureEnum.Debit, TransactionTypeEnum.WithConv, TransactionTypeEnum.Transfer), mvarPtrCommission, plgScrollID, pTDBatchNo, pEntryNode, pOpr, mvarCurrencyCode, VoucherTypesEnum.JournalVoucherCredit, CType(pOrgVchTakenFrom, ModuleTypesEnum))
                                     End If
                                 End If
                                 '''''return branch Ho account entry
@@ -530,7 +530,7 @@ Partial Public Class bDailyTransactions
                                     Else
                                         mvarCrDr = TransactionNatureEnum.Transfer
                                     End If
-                                    mvarVoucherType = VoucherTypesEnum.JournalCreditTran
+                                    mvarVoucherType = VoucherTypesEnum.JournalVoucherCredit
                                     mvarVoucherTakenFrom = CType(pOrgVchTakenFrom, ModuleTypesEnum)
                                     mvarTransactionCode = pTrnHostBr
                                     mvarTDBatchNumber = pTDBatchNo
@@ -560,7 +560,7 @@ Partial Public Class bDailyTransactions
                                             mvarCrDr = TransactionNatureEnum.Credit
                                         End If
                                         mvarTransactionCode = pTrnHostBr
-                                        mvarVoucherType = VoucherTypesEnum.JournalCreditTran
+                                        mvarVoucherType = VoucherTypesEnum.JournalVoucherCredit
                                         mvarVoucherTakenFrom = CType(pOrgVchTakenFrom, ModuleTypesEnum)
                                         TrnProcessType = TransProcessEnum.AcceptNewTransaction
                                         mvarSystemGenerated = 1

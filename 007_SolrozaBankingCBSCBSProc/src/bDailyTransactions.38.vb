@@ -264,7 +264,7 @@ Partial Public Class bDailyTransactions
             UpdateSprDetailsForValidTrn = ds.UpdateSprDetailsForValidTrn(pBranchId, pTrnDate, pAutoNo, pSpr, pAuthoNode)
             ' For a pay order voucher, PayOrderDetails must already be set. The supervisor is
             ' copied to it and saved whatever the update above returned.
-            If VoucherType = Enums.EnumClass.VoucherTypesEnum.ePayOrder Then
+            If VoucherType = Enums.EnumClass.VoucherTypesEnum.PayOrder Then
                 PayOrderDetails.Supervisor = pSpr
                 PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
@@ -281,7 +281,7 @@ Partial Public Class bDailyTransactions
             ds = New dDailytransactions()
             UpdateSprDetailsForValidTrnWithTD = ds.UpdateSprDetailsForValidTrnWithTD(pBranchId, pTrnDate, pAutoNo, pSpr, pAuthoNode, lngTDbatchnumber)
             ' The same pay order rule applies as in UpdateSprDetailsForValidTrn.
-            If VoucherType = Enums.EnumClass.VoucherTypesEnum.ePayOrder Then
+            If VoucherType = Enums.EnumClass.VoucherTypesEnum.PayOrder Then
                 PayOrderDetails.Supervisor = pSpr
                 PayOrderDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End If
@@ -410,7 +410,7 @@ Partial Public Class bDailyTransactions
                 mvarAmount = pAmount
                 mvarTrnType = 3
                 mvarParticulars = pParticulars & GetBusinessMessage(BusinessResource.TransResource, "Trn0466")
-                mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.eTransfer
+                mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                 mvarVoucherTakenFrom = pOrgVchTakenFrom
                 mvarCrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                 mvarScrollID = plgScrollID

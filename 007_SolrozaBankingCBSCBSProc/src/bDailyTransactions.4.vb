@@ -274,7 +274,7 @@ Partial Public Class bDailyTransactions
                         If mvarVoucherType = VoucherTypesEnum.NRETransaction Then
                             getNRDTransaction()
                         End If
-                        If mvarVoucherType = VoucherTypesEnum.PensionCashPayment Or mvarVoucherType = VoucherTypesEnum.PensionXferPayment Then
+                        If mvarVoucherType = VoucherTypesEnum.CashPensionPayment Or mvarVoucherType = VoucherTypesEnum.PensionXferPayment Then
                             GetPensionPayment()
                         End If
                         If mvarVoucherType = VoucherTypesEnum.PIS Then

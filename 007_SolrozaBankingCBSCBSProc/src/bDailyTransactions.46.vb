@@ -225,7 +225,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End If
                 objTempDailyTrn.Particulars = "Locker Rent PL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
-                objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                 objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                 objTempDailyTrn.Authorised = 1
                 objTempDailyTrn.SystemGenerated = 1
@@ -342,7 +342,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                     objTempDailyTrn.Particulars = "Locker Rent GL Voucher Against Trans# " & PropositionNo & _
                            "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                    objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                    objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                     objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                     objTempDailyTrn.Authorised = 1
                     objTempDailyTrn.SystemGenerated = 1
@@ -382,7 +382,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         objTempDailyTrn.Particulars = "Locker Rent GL Voucher Against Trans# " & PropositionNo & _
                                "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                        objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                        objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                         objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                         objTempDailyTrn.Authorised = 1
                         objTempDailyTrn.SystemGenerated = 1
@@ -420,7 +420,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         objTempDailyTrn.Particulars = "Locker Rent PL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                        objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                        objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                         objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                         objTempDailyTrn.Authorised = 1
                         objTempDailyTrn.SystemGenerated = 1
@@ -464,7 +464,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                             objTempDailyTrn.Particulars = "Locker Rent S.tax Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                            objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                            objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                             objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                             objTempDailyTrn.Authorised = 1
                             objTempDailyTrn.SystemGenerated = 1
@@ -511,7 +511,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                     objTempDailyTrn.Particulars = "Locker Rent PL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                    objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                    objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                     objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                     objTempDailyTrn.Authorised = 1
                     objTempDailyTrn.SystemGenerated = 1
@@ -554,7 +554,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                                 objTempDailyTrn.Particulars = "Locker Rent S.tax Voucher Against Trans# " & PropositionNo & _
                                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                                objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                                objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                                 objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                                 objTempDailyTrn.Authorised = 1
                                 objTempDailyTrn.SystemGenerated = 1
@@ -607,7 +607,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                     objTempDailyTrn.Particulars = "Locker Rent GL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                    objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                    objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                     objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                     objTempDailyTrn.Authorised = 1
                     objTempDailyTrn.SystemGenerated = 1
@@ -645,7 +645,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         objTempDailyTrn.Particulars = "Locker Rent GL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                        objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                        objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                         objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                         objTempDailyTrn.Authorised = 1
                         objTempDailyTrn.SystemGenerated = 1
@@ -685,7 +685,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         objTempDailyTrn.Particulars = "Locker Rent PL Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                        objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                        objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                         objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                         objTempDailyTrn.Authorised = 1
                         objTempDailyTrn.SystemGenerated = 1
@@ -724,7 +724,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                             objTempDailyTrn.Particulars = "Locker Rent S.tax Voucher Against Trans# " & PropositionNo & _
                     "  " & DueDate & " TO " & AfterDueDate & "  " & AccountCurrentInRunTime.LockerAccount.LockerType & " - " & AccountCurrentInRunTime.LockerAccount.LockerNumber
 
-                            objTempDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                            objTempDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
                             objTempDailyTrn.TrnProcessType = TransProcessEnum.Loading
                             objTempDailyTrn.Authorised = 1
                             objTempDailyTrn.SystemGenerated = 1

@@ -472,7 +472,7 @@ Partial Public Class bDailyTransactions
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0655") & "|"
                             End If
 
-                        Case EnumClass.VoucherTypesEnum.CashReceipt
+                        Case EnumClass.VoucherTypesEnum.CashReceiptVoucher
                             ' IDA deposits and government transactions are not checked here
                             If mvarVoucherTakenFrom = ModuleTypesEnum.IdaDeposits OrElse mvarVoucherTakenFrom = ModuleTypesEnum.GovtTrn Then
                             Else
@@ -541,7 +541,7 @@ Partial Public Class bDailyTransactions
 
                     ' PPF vouchers need a savings account whose scheme nature is "P", compared
                     ' without regard to case. The check below enforces the reverse rule.
-                    If mvarVoucherType = EnumClass.VoucherTypesEnum.PpfDeposit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfWithdrawal Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfInterestCredit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfInterestDebit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfClosurePayment Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfClosureReceipt Then
+                    If mvarVoucherType = EnumClass.VoucherTypesEnum.PpfDeposit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PPFDepositWithdrawal Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfInterestCredit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfInterestDebit Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfClosurePayment Or mvarVoucherType = EnumClass.VoucherTypesEnum.PpfClosureReceipt Then
                         If myAccount.BaseType <> SchemeBaseTypeEnum.SbPassbook Then
                             blnValidAc = False
                             ErrorStr = ErrorStr & "PPF A/c must be of Savings Type only" & "|"
@@ -594,7 +594,7 @@ Partial Public Class bDailyTransactions
                                 ' And binds tighter than Or here. This reads as (CashReceipt
                                 ' with TrnType 15) or ProcessingFeeDebit or
                                 ' ProcessingFeeCredit.
-                                If VoucherType = EnumClass.VoucherTypesEnum.CashReceipt And TrnType = 15 Or VoucherType = VoucherTypesEnum.ProcessingFeeDebit Or VoucherType = VoucherTypesEnum.ProcessingFeeCredit Then
+                                If VoucherType = EnumClass.VoucherTypesEnum.CashReceiptVoucher And TrnType = 15 Or VoucherType = VoucherTypesEnum.ProcessingFeeDebit Or VoucherType = VoucherTypesEnum.ProcessingFeeCredit Then
                                 Else
                                     blnValidAc = False
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0051") & "|"
@@ -611,7 +611,7 @@ Partial Public Class bDailyTransactions
                         ' empty Case lines accept a voucher without further checks.
                         Select Case mvarVoucherType
                             Case EnumClass.VoucherTypesEnum.PpfDeposit
-                            Case EnumClass.VoucherTypesEnum.PpfWithdrawal
+                            Case EnumClass.VoucherTypesEnum.PPFDepositWithdrawal
                             Case EnumClass.VoucherTypesEnum.PpfInterestCredit
                             Case EnumClass.VoucherTypesEnum.PpfInterestDebit
                             Case EnumClass.VoucherTypesEnum.PpfClosurePayment
@@ -893,7 +893,7 @@ Partial Public Class bDailyTransactions
                                     GoTo TrnInvalid
                                 Else
 
-                                    If (TrnProcessType = EnumClass.TransProcessEnum.TrnWaitingAuth_FromBS Or TrnProcessType = EnumClass.TransProcessEnum.TrnWaitingAuth_FromFS) AndAlso mvarVoucherType = EnumClass.VoucherTypesEnum.CashReceipt And mvarChequeNumber > 0 And mvarCrDr > TransactionNatureEnum.CreditTransferReveral And _BankNature = EnumClass.BankNatureEnum.CooperativeBank Then
+                                    If (TrnProcessType = EnumClass.TransProcessEnum.TrnWaitingAuth_FromBS Or TrnProcessType = EnumClass.TransProcessEnum.TrnWaitingAuth_FromFS) AndAlso mvarVoucherType = EnumClass.VoucherTypesEnum.CashReceiptVoucher And mvarChequeNumber > 0 And mvarCrDr > TransactionNatureEnum.CreditTransferReveral And _BankNature = EnumClass.BankNatureEnum.CooperativeBank Then
 
                                         blnValidAc = False
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0065") & "|"

@@ -389,7 +389,7 @@ Partial Public Class bDailyTransactions
                     Case VoucherTypesEnum.Term_Deposit_Withdrawal_With_Int_Transfer_To_Sb
                     Case VoucherTypesEnum.Cumulative_Deposits_Premature_Withdrawal_with_tds
                     Case VoucherTypesEnum.Term_Deposit_Renewal
-                    Case VoucherTypesEnum.Transfer_Voucher
+                    Case VoucherTypesEnum.TransferVoucher
                     Case VoucherTypesEnum.MIS_Deposits_Premature_Withdrawal_with_tds
 
                     Case Else

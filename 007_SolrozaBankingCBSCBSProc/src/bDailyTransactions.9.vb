@@ -112,7 +112,7 @@ Partial Public Class bDailyTransactions
                 End If
 wteltevia:
                 Select Case VoucherType
-                    Case EnumClass.VoucherTypesEnum.Debit, VoucherTypesEnum.DebitConsolidated
+                    Case EnumClass.VoucherTypesEnum.DebitVoucher, VoucherTypesEnum.DebitConsolidated
                         Select Case BaseType
                             Case EnumClass.BaseTypeEnum.DailyDeposit
                                 ' Daily deposit debits without a cheque (number 0) are held to the
@@ -184,7 +184,7 @@ wteltevia:
                             IsValidDebitsCash = False
                             Exit Function
                         End If
-                    Case VoucherTypesEnum.CPCS_TRAN
+                    Case VoucherTypesEnum.CPCSTransaction
                         If IsValidCPCSPayment() = False Then
                             IsValidDebitsCash = False
                             Exit Function
@@ -316,7 +316,7 @@ wteltevia:
                     IsValidDebitsTransfer = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0107") & "|"
                     Exit Function
-                Case EnumClass.VoucherTypesEnum.Debit, VoucherTypesEnum.Debit_Reversal, EnumClass.VoucherTypesEnum.DebitConsolidated
+                Case EnumClass.VoucherTypesEnum.DebitVoucher, VoucherTypesEnum.Debit_Reversal, EnumClass.VoucherTypesEnum.DebitConsolidated
                     If VoucherTakenFrom = EnumClass.ModuleTypesEnum.CashPayment Then
                         If IsValidForOthPay(False) = False Then
                             IsValidDebitsTransfer = False
@@ -362,7 +362,7 @@ wteltevia:
                         IsValidDebitsTransfer = False
                         Exit Function
                     End If
-                Case EnumClass.VoucherTypesEnum.CPCS_TRAN
+                Case EnumClass.VoucherTypesEnum.CPCSTransaction
                     If IsValidCPCSPayment() = False Then
                         IsValidDebitsTransfer = False
                         Exit Function
@@ -421,7 +421,7 @@ wteltevia:
                 Exit Function
             End If
             Select Case VoucherType
-                Case EnumClass.VoucherTypesEnum.Debit, VoucherTypesEnum.DebitConsolidated
+                Case EnumClass.VoucherTypesEnum.DebitVoucher, VoucherTypesEnum.DebitConsolidated
                     ' A clearing debit without a cheque only warns, and KhataBook accounts get no
                     ' warning at all.
                     If ChequeNumber = 0 Then
@@ -467,7 +467,7 @@ wteltevia:
                         IsValidDebitsClearing = False
                         Exit Function
                     End If
-                Case EnumClass.VoucherTypesEnum.CPCS_TRAN
+                Case EnumClass.VoucherTypesEnum.CPCSTransaction
                     If IsValidCPCSPayment() = False Then
                         IsValidDebitsClearing = False
                         Exit Function
@@ -562,7 +562,7 @@ wteltevia:
             If ChannelID = 0 Then
                 If mvarVoucherTakenFrom = EnumClass.ModuleTypesEnum.CurrencyExchange Then
                 Else
-                    If (VoucherType = EnumClass.VoucherTypesEnum.Debit Or VoucherType = VoucherTypesEnum.DebitConsolidated Or VoucherType = VoucherTypesEnum.Debit_Reversal Or (_BankNature = BankNatureEnum.Thrift And (VoucherType = EnumClass.VoucherTypesEnum.CashPayment Or VoucherType = VoucherTypesEnum.TotalAmount))) Then
+                    If (VoucherType = EnumClass.VoucherTypesEnum.DebitVoucher Or VoucherType = VoucherTypesEnum.DebitConsolidated Or VoucherType = VoucherTypesEnum.Debit_Reversal Or (_BankNature = BankNatureEnum.Thrift And (VoucherType = EnumClass.VoucherTypesEnum.CashPayment Or VoucherType = VoucherTypesEnum.TotalAmount))) Then
                         ' An empty cheque date is always an error, even where an invalid date
                         ' would only warn.
                         If IsDateNull(ChequeDate) Then

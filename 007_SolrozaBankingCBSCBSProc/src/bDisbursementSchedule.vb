@@ -795,7 +795,7 @@ NoUpdate:
                 myDailyTrn.AuthorisationNode = pTerminalId
                 myDailyTrn.AuthorisationTime = Now
                 myDailyTrn.VoucherTakenFrom = ModuleTypesEnum.Advances
-                myDailyTrn.VoucherType = VoucherTypesEnum.Contra
+                myDailyTrn.VoucherType = VoucherTypesEnum.ContraVoucher
                 myDailyTrn.TrnProcessType = TransProcessEnum.TransferVoucher
                 myDailyTrn.DepositNumber = 0
                 myDailyTrn.SystemGenerated = 1

@@ -252,7 +252,7 @@ ResumeHere:
                         .DepositNumber = 0
                         .TrnDate = WorkingDate
                         .Amount = mIntRow.Item("Amount")
-                        .VoucherType = VoucherTypesEnum.Transfer
+                        .VoucherType = VoucherTypesEnum.TransferVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.Daily
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
@@ -279,7 +279,7 @@ ResumeHere:
                         .AcNo = mIntRow.Item("AcNo")
                         .TrnDate = WorkingDate
                         .Amount = mIntRow.Item("Amount")
-                        .VoucherType = VoucherTypesEnum.Transfer
+                        .VoucherType = VoucherTypesEnum.TransferVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.Daily
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed

@@ -186,7 +186,7 @@ Partial Public Class bFDInterest
                             .CrDr = TransactionNatureEnum.Credit
                         End If
                     End If
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.Chq_Ser
                     .OperatorID = Operator_Renamed
                     .Supervisor = Operator_Renamed

@@ -63,7 +63,7 @@ Partial Public Class bFDInterest
                     .AcNo = pAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurAmt
-                    .VoucherType = VoucherTypesEnum.Contra
+                    .VoucherType = VoucherTypesEnum.ContraVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.ClampBased
                     .OperatorID = Operator_Renamed
                     .Supervisor = Operator_Renamed
@@ -193,7 +193,7 @@ Partial Public Class bFDInterest
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = vcurIntAmount
-                                        .VoucherType = VoucherTypesEnum.Contra
+                                        .VoucherType = VoucherTypesEnum.ContraVoucher
                                         .VoucherTakenFrom = ModuleTypesEnum.ClampBased
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
@@ -257,7 +257,7 @@ Partial Public Class bFDInterest
 
                                         End If
                                         If .Accounts.BaseType = 5 Then .VoucherType = VoucherTypesEnum.DDS
-                                        If .Accounts.BaseType = 6 And .Accounts.SchemeNature = "R" Then .VoucherType = VoucherTypesEnum.RD : .DepositNumber = 1
+                                        If .Accounts.BaseType = 6 And .Accounts.SchemeNature = "R" Then .VoucherType = VoucherTypesEnum.RecurringDeposit : .DepositNumber = 1
 
                                         .EntryNode = CType(mvarNodeid, Short)
                                         .AuthorisationNode = CType(mvarNodeid, Short)
@@ -271,7 +271,7 @@ nextAcSeq:
                             Next
                             ' The loop can leave the voucher type as cheque, draft, DDS or RD, so
                             ' it is set back before the balancing debit.
-                            .VoucherType = VoucherTypesEnum.Contra
+                            .VoucherType = VoucherTypesEnum.ContraVoucher
 
                             ' The balancing debit uses the sum of the shares actually posted, not
                             ' pCurAmt. This keeps it equal to the credits when accounts were

@@ -93,7 +93,7 @@ Partial Public Class bFDInterest
                 .dlyTrnDate = WorkingDate
                 .Amount = pCurAmt
                 .dlyTrnAmount = pCurAmt
-                .dlyVoucherType = VoucherTypesEnum.Deposits
+                .dlyVoucherType = VoucherTypesEnum.Deposit_Voucher
                 .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                 .dlyOperator = Operator_Renamed
                 .dlySupervisor = Operator_Renamed
@@ -233,7 +233,7 @@ Partial Public Class bFDInterest
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = mInterest
-                                        .VoucherType = VoucherTypesEnum.Deposits
+                                        .VoucherType = VoucherTypesEnum.Deposit_Voucher
                                         .VoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
@@ -385,7 +385,7 @@ Partial Public Class bFDInterest
                                                         .dlyTrnDate = WorkingDate
                                                         .Amount = Math.Abs(pCurAmt)
                                                         .dlyTrnAmount = Math.Abs(pCurAmt)
-                                                        .dlyVoucherType = VoucherTypesEnum.Deposits
+                                                        .dlyVoucherType = VoucherTypesEnum.Deposit_Voucher
                                                         .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                                         .dlyOperator = Operator_Renamed
                                                         .dlySupervisor = Operator_Renamed
@@ -572,7 +572,7 @@ Partial Public Class bFDInterest
                                                             .dlyTrnDate = WorkingDate
                                                             .Amount = mInterest
                                                             .dlyTrnAmount = mInterest
-                                                            .dlyVoucherType = VoucherTypesEnum.Deposits
+                                                            .dlyVoucherType = VoucherTypesEnum.Deposit_Voucher
                                                             .dlyVoucherTakenFrom = ModuleTypesEnum.FixedDeposit
                                                             .dlyOperator = Operator_Renamed
                                                             .dlySupervisor = Operator_Renamed
@@ -621,7 +621,7 @@ Partial Public Class bFDInterest
 
 
                         With mTrn
-                            .dlyVoucherType = VoucherTypesEnum.Deposits
+                            .dlyVoucherType = VoucherTypesEnum.Deposit_Voucher
                             ' A balancing entry is made only when at least one share was saved.
                             ' Its amount is the saved total, for example 600 + 400 = 1000 with the
                             ' list "A=60 / B=40 / ".

@@ -230,10 +230,10 @@ Partial Public Class bFDInterest
                                         If (.Accounts.GLPL.AccountNature = 8) Or (.Accounts.GLPL.AccountNature = 5) Then
                                             If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                             If .Accounts.GLPL.AccountNature = 8 Then
-                                                .VoucherType = VoucherTypesEnum.Cash
+                                                .VoucherType = VoucherTypesEnum.CashVoucher
                                                 .RemitDetails.SUBTRCODE = "BC"
                                             Else
-                                                .VoucherType = VoucherTypesEnum.Transfer
+                                                .VoucherType = VoucherTypesEnum.TransferVoucher
                                                 .RemitDetails.SUBTRCODE = "DD"
                                                 .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                             End If
@@ -379,10 +379,10 @@ Partial Public Class bFDInterest
                                 vIsRemitRtnNode = True
                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                 If BaseType = BaseTypeEnum.Deposit Then
-                                    .VoucherType = VoucherTypesEnum.Cash
+                                    .VoucherType = VoucherTypesEnum.CashVoucher
                                     .RemitDetails.SUBTRCODE = "BC"
                                 Else
-                                    .VoucherType = VoucherTypesEnum.Transfer
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                     .RemitDetails.SUBTRCODE = "DD"
                                     .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                 End If

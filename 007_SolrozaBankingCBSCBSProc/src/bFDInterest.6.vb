@@ -80,7 +80,7 @@ Partial Public Class bFDInterest
                         .dlyCrDr = Enums.EnumClass.TransTypeEnum.Cleared
                     End If
                 End If
-                .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+                .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                 .dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.TermDepositModule
                 .dlyOperator = Operator_Renamed
                 .dlySupervisor = .dlyOperator

@@ -80,7 +80,7 @@ Private Function PostForCummPartyApply(ByVal pAcNo As Double, ByVal pCurAmt As D
                 .TrnDate = WorkingDate
 
                 .Amount = pCurAmt
-                .VoucherType = VoucherTypesEnum.Transfer
+                .VoucherType = VoucherTypesEnum.TransferVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
@@ -218,7 +218,7 @@ CreditParty:
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = CDec(pPostCurAmt)
-                                        .VoucherType = VoucherTypesEnum.Transfer
+                                        .VoucherType = VoucherTypesEnum.TransferVoucher
                                         .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
@@ -346,7 +346,7 @@ CreditParty:
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = System.Math.Abs(pCurAmt)
-                                        .VoucherType = VoucherTypesEnum.Transfer
+                                        .VoucherType = VoucherTypesEnum.TransferVoucher
                                         .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
@@ -381,7 +381,7 @@ CreditParty:
                                         .TrnType = 21
                                         .TrnDate = WorkingDate
                                         .Amount = CDec(pPostCurAmt)
-                                        .VoucherType = VoucherTypesEnum.Transfer
+                                        .VoucherType = VoucherTypesEnum.TransferVoucher
                                         .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                         .OperatorID = Operator_Renamed
                                         .Supervisor = Operator_Renamed
@@ -505,7 +505,7 @@ NextItm:
                         Next
                     End If
                     '--- CREDIT IN PARTY A/C
-                    objDailyTrn.VoucherType = VoucherTypesEnum.Transfer
+                    objDailyTrn.VoucherType = VoucherTypesEnum.TransferVoucher
 
                     ' The balancing debit is posted only if some share or the ECS credit went
                     ' through. It goes to the interest payable account when that is separate from

@@ -226,7 +226,7 @@ FD:
                         .DepositNumber = 0
                         .TrnDate = WorkingDate
                         .Amount = CDec(rsrow("Amount"))
-                        .VoucherType = VoucherTypesEnum.Payment
+                        .VoucherType = VoucherTypesEnum.PaymentVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
@@ -250,7 +250,7 @@ FD:
                             .AcNo = CDbl(rsrow("AcNo"))
                             .TrnDate = WorkingDate
                             .Amount = CDec(rsrow("Amount"))
-                            .VoucherType = VoucherTypesEnum.Payment
+                            .VoucherType = VoucherTypesEnum.PaymentVoucher
                             .VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
                             .OperatorID = Operator_Renamed
                             .Supervisor = Operator_Renamed

@@ -44,7 +44,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                 .AcNo = pAcNo
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = VoucherTypesEnum.Others
+                .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                 .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
@@ -195,7 +195,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                             .TrnType = 21
                             .TrnDate = WorkingDate
                             .Amount = vDistAmt
-                            .VoucherType = VoucherTypesEnum.Others
+                            .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                             .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                             .OperatorID = Operator_Renamed
                             .Supervisor = Operator_Renamed
@@ -259,7 +259,7 @@ NextRecord:
                     Next
                     ' Clears any cheque, draft or transfer voucher type left by the last linked
                     ' account before the balancing entries.
-                    .VoucherType = VoucherTypesEnum.Others
+                    .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                     ' The balancing credit is the sum actually posted, not the net interest, so
                     ' skipped accounts and rounding are not charged. It goes to the payable GL
                     ' when that GL is separate, otherwise to the deposit account.

@@ -194,7 +194,7 @@ Partial Public Class bFDInterest_Old
                         .DepositNumber = 0
                         .TrnDate = WorkingDate
                         .Amount = vCurVal
-                        .VoucherType = VoucherTypesEnum.Journal
+                        .VoucherType = VoucherTypesEnum.JournalVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
@@ -245,7 +245,7 @@ Partial Public Class bFDInterest_Old
                                 .DepositNumber = 0
                                 .TrnDate = WorkingDate
                                 .Amount = pCurAmt
-                                .VoucherType = VoucherTypesEnum.Journal
+                                .VoucherType = VoucherTypesEnum.JournalVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                                 .OperatorID = Operator_Renamed
                                 .Supervisor = Operator_Renamed
@@ -335,7 +335,7 @@ Partial Public Class bFDInterest_Old
                 .DepositNumber = objDeposit.DepositNumber
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = VoucherTypesEnum.Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
@@ -358,7 +358,7 @@ Partial Public Class bFDInterest_Old
                         .DepositNumber = objDeposit.DepositNumber
                         .TrnDate = WorkingDate
                         .Amount = pCurAmt
-                        .VoucherType = VoucherTypesEnum.Journal
+                        .VoucherType = VoucherTypesEnum.JournalVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = Operator_Renamed
                         .Supervisor = Operator_Renamed
@@ -427,7 +427,7 @@ Partial Public Class bFDInterest_Old
                 .DepositNumber = 0
                 .TrnDate = WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = VoucherTypesEnum.Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                 .OperatorID = Operator_Renamed
                 .Supervisor = Operator_Renamed
@@ -528,7 +528,7 @@ Partial Public Class bFDInterest_Old
                         .CrDr = TransactionNatureEnum.Debit
                     End If
                 End If
-                .VoucherType = VoucherTypesEnum.Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
 
 
                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess

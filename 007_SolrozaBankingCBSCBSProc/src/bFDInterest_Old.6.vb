@@ -94,7 +94,7 @@ Partial Public Class bFDInterest_Old
                 .AcNo = pAcNo
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = VoucherTypesEnum.Other
+                .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                 .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
@@ -206,7 +206,7 @@ Partial Public Class bFDInterest_Old
                                 .TrnType = TransactionTypesEnum.Cash_Deposit
                                 .TrnDate = Me.WorkingDate
                                 .Amount = eCurAmount
-                                .VoucherType = VoucherTypesEnum.Other
+                                .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                                 .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                 .OperatorID = Me.Operator_Renamed
                                 .Supervisor = Me.Operator_Renamed
@@ -243,7 +243,7 @@ Partial Public Class bFDInterest_Old
                                     .RemitDetails.Commission = 0
                                 End If
                                 If .Accounts.BaseType = AccountBaseEnum.TermLoans Then
-                                    .VoucherType = VoucherTypesEnum.TRANSFER
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                 End If
                                 If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     eTotalTransAmount = eTotalTransAmount + eCurAmount
@@ -322,7 +322,7 @@ Partial Public Class bFDInterest_Old
                                             .TrnType = TransactionTypesEnum.Cash_Deposit
                                             .TrnDate = Me.WorkingDate
                                             .Amount = Math.Abs(pCurAmt)
-                                            .VoucherType = VoucherTypesEnum.Other
+                                            .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                                             .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                             .OperatorID = Me.Operator_Renamed
                                             .Supervisor = Me.Operator_Renamed
@@ -351,7 +351,7 @@ Partial Public Class bFDInterest_Old
                                             .TrnType = TransactionTypesEnum.Cash_Deposit
                                             .TrnDate = Me.WorkingDate
                                             .Amount = eCurAmount
-                                            .VoucherType = VoucherTypesEnum.Other
+                                            .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                                             .VoucherTakenFrom = ModuleTypesEnum.DepositModule
                                             .OperatorID = Me.Operator_Renamed
                                             .Supervisor = Me.Operator_Renamed
@@ -400,7 +400,7 @@ Partial Public Class bFDInterest_Old
                                                 .RemitDetails.Commission = 0
                                             End If
                                             If .Accounts.BaseType = AccountBaseEnum.TermLoans Then
-                                                .VoucherType = VoucherTypesEnum.TRANSFER
+                                                .VoucherType = VoucherTypesEnum.TransferVoucher
                                             End If
                                             ' A recurring deposit target is posted as an RD
                                             ' closure voucher with deposit number 1.
@@ -421,7 +421,7 @@ Partial Public Class bFDInterest_Old
                 End If
                 ' Reset here because the last credit may have left BC, DD, TRANSFER or RDClosure
                 ' voucher types.
-                objDailyTran.VoucherType = VoucherTypesEnum.Other
+                objDailyTran.VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                 ' The offsetting debit equals the total actually credited. It goes to the separate
                 ' payable account when there is one, otherwise to the deposit account.
                 If eTotalTransAmount > 0 Then

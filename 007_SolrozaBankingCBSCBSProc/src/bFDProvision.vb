@@ -890,7 +890,7 @@ Public Class bFDProvision
                     .AcNo = pdblAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurTaxAmt
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.IntPayableForSaving
                     .Particulars = " TDS Deduction "
                     .OperatorID = Operator_Renamed

@@ -258,7 +258,7 @@ Partial Public Class bFriTrans
                                         .CrDr = TransactionNatureEnum.Credit
                                         .TrnType = TransactionTypeEnum.TTType
                                         .VoucherTakenFrom = ModuleTypesEnum.Upload
-                                        .VoucherType = VoucherTypesEnum.System
+                                        .VoucherType = VoucherTypesEnum.SystemVoucher
                                         .Particulars = Particulars
                                         .Authorised = AuthorisedEnum.Authorised
                                         .EntryNode = mvarNodeID

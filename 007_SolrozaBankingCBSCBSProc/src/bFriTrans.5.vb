@@ -172,7 +172,7 @@ NextData:
 						.CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
 						.Amount = rsData.Item("Amount")
 						.TrnType = 3
-						.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+						.VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
 						.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Transfer
 						.EntryNode = mvarNodeID
 						.AuthorisationNode = mvarNodeID
@@ -278,7 +278,7 @@ NextData:
 						End If
 						.Amount = rsData.Item("Amount")
 						' This resets the voucher type that the previous row's second leg changed.
-						.VoucherType = Enums.EnumClass.VoucherTypesEnum.Transfer
+						.VoucherType = Enums.EnumClass.VoucherTypesEnum.TransferVoucher
 						.VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Transfer
 						.TrnType = 3
 						.EntryNode = mvarNodeID

@@ -82,7 +82,7 @@ Partial Public Class bGuaranteeIssue
                 .EntryNode = EntryNode
                 .EntryTime = Now
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
-                .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
+                .VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 .PrintImmediate = 1
                 ' TransactionCode is set only here; the customer voucher and the liability
                 ' posting reuse this object and keep this value.
@@ -130,7 +130,7 @@ Partial Public Class bGuaranteeIssue
                 .EntryNode = EntryNode
                 .EntryTime = Now
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
-                .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
+                .VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then
@@ -226,7 +226,7 @@ Partial Public Class bGuaranteeIssue
                 .EntryNode = EntryNode
                 .EntryTime = Now
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
-                .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
+                .VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 .PrintImmediate = 1
                 ' As in the invoke posting, this TransactionCode carries over to the customer
                 ' voucher and the liability entry.
@@ -269,7 +269,7 @@ Partial Public Class bGuaranteeIssue
                 .EntryNode = EntryNode
                 .EntryTime = Now
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.BankGuaranteeModule ' added 01-01-08
-                .VoucherType = EnumClass.VoucherTypesEnum.VchTypeContra
+                .VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 .PrintImmediate = 1
                 .CurrencyCode = Me.pCurrencyCode
                 If .IsValid() = True Then

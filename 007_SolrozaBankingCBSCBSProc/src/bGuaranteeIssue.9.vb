@@ -313,7 +313,7 @@ Partial Public Class bGuaranteeIssue
                     .Supervisor = Supervisor
                     .Amount = pComm
                     .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
-                    .VoucherType = VoucherTypesEnum.Payment
+                    .VoucherType = VoucherTypesEnum.PaymentVoucher
                     .EntryNode = EntryNode
                     .EntryTime = DateTime.Now
                     .AuthorisationNode = AuthorisedNode

@@ -113,7 +113,7 @@ Partial Public Class bIntApply
                             .Particulars = strOldTranDetail
                             .EntryNode = mvarEntryNode
                             .TrnType = 21
-                            .VoucherType = VoucherTypesEnum.Journal
+                            .VoucherType = VoucherTypesEnum.JournalVoucher
                             .VoucherTakenFrom = ModuleTypesEnum.Interest
                             .BranchCode = CInt(rs("BranchCode"))
                             .Supervisor = OperatorID

@@ -553,7 +553,7 @@ Public Class bInterBranchGLPLTransfer
                     .dlyParticulars = drRow!DebitParti.ToString.Trim
                     .dlyChequeNo = 0
                     .dlyChequeDate = lngWorkingDate
-                    .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.Cash
+                    .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.CashVoucher
                     .dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.INB
                     .dlyEntryNode = CShort(drRow!EntryNode)
                     .dlyOperator = CShort(drRow!EntryOpr)
@@ -592,7 +592,7 @@ Public Class bInterBranchGLPLTransfer
                     .dlyParticulars = drRow!CreditParti.ToString.Trim
                     .dlyChequeNo = 0
                     .dlyChequeDate = lngWorkingDate
-                    .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.Cash
+                    .dlyVoucherType = Enums.EnumClass.VoucherTypesEnum.CashVoucher
                     .dlyVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.INB
                     .dlyEntryNode = CShort(drRow!EntryNode)
                     .dlyOperator = CShort(drRow!EntryOpr)

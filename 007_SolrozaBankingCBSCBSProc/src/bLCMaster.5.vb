@@ -88,7 +88,7 @@ Partial Public Class bLCMaster
                 .LedgerNumber = mLedger
                 .VoucherNumber = 1
                 .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-                .VoucherType = VoucherTypesEnum.MiscTrn
+                .VoucherType = VoucherTypesEnum.MiscVoucher
 
                 .TrnProcessType = TransProcessEnum.iCBS
 

@@ -300,9 +300,9 @@ Public Class bLoanODChargesHistory
                         ErrorStr = ""
                         ' The credit to profit and loss is only attempted after the debit to the
                         ' borrower is saved.
-                        If sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Debit, lAcno, ldrRow("Acno"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.Others) Then
+                        If sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Debit, lAcno, ldrRow("Acno"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.OTHERSVOUCHER) Then
                             lAcno = "Cr PL for Loan Overdue Charge For A/c " & ldrRow("ACNo")
-                            Call sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Credit, lAcno, ldrRow("PLAcNo"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.Transfer)
+                            Call sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Credit, lAcno, ldrRow("PLAcNo"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.TransferVoucher)
                         End If
                     End If
                 End If

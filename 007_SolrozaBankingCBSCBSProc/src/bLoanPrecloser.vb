@@ -673,7 +673,7 @@ Public Class bLoanPrecloser
                     .CrDr = TransactionNatureEnum.enmNDr
                     .ChequeNumber = 0
                     .ChequeDate = .TrnDate
-                    .VoucherType = VoucherTypesEnum.enmVTCashDeposit
+                    .VoucherType = VoucherTypesEnum.CashDeposit
                     .VoucherTakenFrom = ModuleTypesEnum.enmMTLoanPreCloser
                     ' The second leg is flagged as not system-generated, whatever the first leg
                     ' carried.

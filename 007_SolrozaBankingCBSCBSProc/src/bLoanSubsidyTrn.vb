@@ -556,7 +556,7 @@ Public Class bLoanSubsidyTrn
                     ' The cheque date takes the working date, and the cheque number is zeroed,
                     ' since this leg is not drawn on a cheque.
                     .ChequeDate = .TrnDate
-                    .VoucherType = VoucherTypesEnum.Journal
+                    .VoucherType = VoucherTypesEnum.JournalVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.LoanSubsidy
                     .SystemGenerated = 0
                     .InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -558,7 +558,7 @@ Public Class bLockerOperationCharges
                         .CrDr = TransactionNatureEnum.CashCredit
                         .TrnType = 1
                     End If
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .TrnType = 15
                     .VoucherTakenFrom = ModuleTypesEnum.Locker
                     .OperatorID = OperatorId

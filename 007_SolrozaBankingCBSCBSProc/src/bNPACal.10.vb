@@ -55,7 +55,7 @@ Partial Public Class bNpaCal
                     .TrnType = EnumTransactionType.TransferCr
                     .Amount = pIntProvAmt
                     .AcType = gAccountType(NpaIntCrAc)
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                     If pIsRevVch = True Then
                         .Particulars = "NPA Interest Provision Reversal Against A/c# " & pAcno
@@ -108,7 +108,7 @@ Partial Public Class bNpaCal
                     Else
                         .Particulars = "NPA Principal Provision Against A/c# " & pAcno
                     End If
-                    .VoucherType = VoucherTypesEnum.Transfer
+                    .VoucherType = VoucherTypesEnum.TransferVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                     .OperatorID = pOpr
                     .EntryNode = pNode
@@ -321,7 +321,7 @@ ExitProc:
                                 .AcType = gAccountType(oAccount)
                                 .CrDr = TransactionNatureEnum.Debit
                                 .TrnType = 26
-                                .VoucherType = VoucherTypesEnum.Transfer
+                                .VoucherType = VoucherTypesEnum.TransferVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                                 .Particulars = "Application for Ind7 Int Payable A/c Against Party A/c# " & pAcno
                                 .Amount = pIntInd7Amt
@@ -436,7 +436,7 @@ ExitProc:
                         .TrnType = EnumTransactionType.TransferCr
                         .Amount = mIntProvAmt
                         .AcType = gAccountType(NpaIntCrAc)
-                        .VoucherType = VoucherTypesEnum.Transfer
+                        .VoucherType = VoucherTypesEnum.TransferVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         If IsReversed Then
                             .Particulars = "NPA Interest Provision Reversal Against A/c# " & mAcNo
@@ -483,7 +483,7 @@ ExitProc:
                         Else
                             .Particulars = "NPA Principal Provision Against A/c# " & mAcNo
                         End If
-                        .VoucherType = VoucherTypesEnum.Transfer
+                        .VoucherType = VoucherTypesEnum.TransferVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                         .OperatorID = pOpr
                         .EntryNode = pNode

@@ -121,7 +121,7 @@ Partial Public Class bNewDate
                                 If CaseType = "D" Then
                                     VoucherType = vcNewDeposit
                                 Else
-                                    VoucherType = IIf(CaseType = "F", VoucherTypesEnum.vcFDClosed, VoucherTypesEnum.vcTDClosed)
+                                    VoucherType = IIf(CaseType = "F", VoucherTypesEnum.FixedDepositClosure, VoucherTypesEnum.TDClosing)
                                 End If
 
                                 Particulars = "Amount transferred to Lien Account " & RDAmount

@@ -51,7 +51,7 @@ Partial Public Class bNewDate
                 .SystemGenerated = True
                 .VoucherTakenFrom = ModuleTypesEnum.NewDate
                 .TrnProcessType = TransProcessEnum.DayEndProcess
-                If VoucherType <> 0 Then .VoucherType = VoucherType Else .VoucherType = VoucherTypesEnum.Payment
+                If VoucherType <> 0 Then .VoucherType = VoucherType Else .VoucherType = VoucherTypesEnum.PaymentVoucher
                 ' VoucherType is cleared after use, so each posting must set its own type or it
                 ' falls back to Payment.
                 VoucherType = 0
@@ -277,7 +277,7 @@ Partial Public Class bNewDate
                                     AcNo = InterestPayableAcno
                                     Particulars = "Int trfr from " & .Acno & "/" & .DepositNumber
                                     TrnType = 3
-                                    VoucherType = VoucherTypesEnum.Payment
+                                    VoucherType = VoucherTypesEnum.PaymentVoucher
                                     DailyTransaction()
                                 End If
                                 .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
@@ -371,13 +371,13 @@ Partial Public Class bNewDate
                             AcNo = rsMain.Rows(I).Item("BaseGlPlAc")
                             BranchCode = rsMain.Rows(I).Item("BranchCode")
                             Particulars = rsMain.Rows(I).Item("Particulars")
-                            VoucherType = VoucherTypesEnum.Payment
+                            VoucherType = VoucherTypesEnum.PaymentVoucher
                             If DailyTransaction() Then
                                 AcNo = rsMain.Rows(I).Item("ToGlPlAc")
                                 ' The second leg takes the opposite side, 3 against 6. Any code
                                 ' other than 3 becomes 3.
                                 If CreditDebit = 3 Then CreditDebit = 6 Else CreditDebit = 3
-                                VoucherType = VoucherTypesEnum.Payment
+                                VoucherType = VoucherTypesEnum.PaymentVoucher
                                 If DailyTransaction() Then
                                     ' A row is marked amortised only when both legs posted. A row
                                     ' that fails stays unmarked and is picked up on a later run.

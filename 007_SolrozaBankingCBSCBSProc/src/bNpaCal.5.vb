@@ -327,7 +327,7 @@ Partial Public Class bNpaCal
                     .TrnAuto = UserId
                     .Particulars = nParticular
                     .TrnProcessType = TransProcessEnum.BatchProcessing
-                    .VoucherType = VoucherTypesEnum.enuCash
+                    .VoucherType = VoucherTypesEnum.CashVoucher
 
                     .BranchCode = BrCode
                     .VoucherTakenFrom = ModuleTypesEnum.enuHoForm

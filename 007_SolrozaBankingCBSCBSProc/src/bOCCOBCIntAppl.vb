@@ -968,7 +968,7 @@ ExitSub:
                 .AcNo = pPartyAcNo
                 .SystemGenerated = 1
                 .DenominationFlag = 1
-                .VoucherType = EnumClass.VoucherTypesEnum.enVoucher
+                .VoucherType = EnumClass.VoucherTypesEnum.Voucher
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Accounts
                 .Amount = CType(pIntAmt, Decimal)
                 .TrnDate = pWrkDt
@@ -978,7 +978,7 @@ ExitSub:
                 .CrDr = EnumClass.TransactionNatureEnum.enAssetDebit
                 .TrnType = EnumClass.TransactionNatureEnum.enAssetDebit
                 .AcNo = pIntRecGlAc
-                .VoucherType = EnumClass.VoucherTypesEnum.enVoucher
+                .VoucherType = EnumClass.VoucherTypesEnum.Voucher
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Accounts
                 .Amount = CType(pIntAmt, Decimal)
                 .TrnDate = pWrkDt

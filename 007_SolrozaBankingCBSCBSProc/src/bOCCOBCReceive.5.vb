@@ -93,10 +93,10 @@ Partial Public Class bOCCOBCReceive
                 ' The source module is outward clearing either way.
                 If ReceiveBy = 0 Then
                     .VoucherTakenFrom = ModuleTypesEnum.OutwardClearing
-                    .VoucherType = VoucherTypesEnum.CreditVouchers
+                    .VoucherType = VoucherTypesEnum.CreditVoucher
                 Else
                     .VoucherTakenFrom = ModuleTypesEnum.OutwardClearing
-                    .VoucherType = VoucherTypesEnum.DebitVouchers
+                    .VoucherType = VoucherTypesEnum.DebitVoucher
                 End If
 
                 ' Each posting draws the next number from the ScrollID running sequence.

@@ -704,7 +704,7 @@ Public Class bPDCTransaction
                         .LoanRecCharges = Me.mvarLoanRecCharges
                         .LoanRecPenal = Me.mvarLoanRecPenal
                     Else
-                        .VoucherType = VoucherTypesEnum.Others
+                        .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                     End If
                     .VoucherTakenFrom = ModuleTypesEnum.PDCTransactions
                     .LedgerNumber = 0

@@ -61,7 +61,7 @@ Partial Public Class bRemitTransaction
                                 .CrDr = CType(IIf(ChargeDebitBy = 0, 4, 6), EnumClass.TransactionNatureEnum)
 
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.RemittanceModule
-                                .VoucherType = EnumClass.VoucherTypesEnum.Cash
+                                .VoucherType = EnumClass.VoucherTypesEnum.CashVoucher
 
                             End If
 
@@ -93,7 +93,7 @@ Partial Public Class bRemitTransaction
                                 .CrDr = CType(IIf(ChargeDebitBy = 0, 1, 3), EnumClass.TransactionNatureEnum)
 
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.RemittanceModule
-                                .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
 
                             End If
 
@@ -226,12 +226,12 @@ Partial Public Class bRemitTransaction
                             If DDBCType = EnumClass.RemittanceParam.BC Then
                                 .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate BC/PO Issue "
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.POBC
-                                .VoucherType = EnumClass.VoucherTypesEnum.Clearing
+                                .VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher
 
                             Else
                                 .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate DD Issue against old " & InstrumentAlpha & "-" & CStr(InstrumentNumber)
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.DDIssue
-                                .VoucherType = EnumClass.VoucherTypesEnum.Cash
+                                .VoucherType = EnumClass.VoucherTypesEnum.CashVoucher
 
                             End If
 
@@ -251,13 +251,13 @@ Partial Public Class bRemitTransaction
                                 ' because it is reset only inside the posting block below.
                                 .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate DD ISSUE against new Auto " & .TrnAuto
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.DDIssue
-                                .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
 
                             ElseIf Me.DDBCType = EnumClass.RemittanceParam.BC Then
                                 .RemitDetails.Favouring = .PayOrderDetails.Favouring
                                 .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate BC/PO ISSUE"
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.POBC
-                                .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
 
                             End If
 
@@ -284,7 +284,7 @@ Partial Public Class bRemitTransaction
                                     End If
                                 End If
 
-                                .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
 
                                 If DDBCType = EnumClass.RemittanceParam.BC Then
                                     .Particulars = CStr(Me.DraftCode) & " : " & InstrumentAlpha & CStr(InstrumentNumber) & " : BC Duplicate - BC Charges Cr"
@@ -314,7 +314,7 @@ Partial Public Class bRemitTransaction
                                 DbGLAccNo = Me.DebitAcno
                                 DbAmount = Me.ChargeAmount
                                 .CrDr = CType(IIf(ChargeDebitBy = 0, 4, 6), EnumClass.TransactionNatureEnum)
-                                .VoucherType = EnumClass.VoucherTypesEnum.Transfer
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                                 If DDBCType = EnumClass.RemittanceParam.BC Then
                                     .Particulars = InstrumentAlpha & CStr(InstrumentNumber) & " : Duplicate Charges Dr - PO"
                                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.POBC

@@ -631,7 +631,7 @@ Public Class bStaffSalary
                     objDaily.VoucherType = VoucherTypesEnum.PuklaVoucher
                 ElseIf dt.Rows(0)("BaseType") = BaseTypeEnum.SchemeAccounts Then
                     If UCase(dt.Rows(0)("SchemeNature")) = "R" Then
-                        objDaily.VoucherType = VoucherTypesEnum.RDVoucher
+                        objDaily.VoucherType = VoucherTypesEnum.RecurringDeposit
                     End If
                 End If
 

@@ -372,7 +372,7 @@ Partial Public Class bStandingInstruction
                             If BaseType = BaseTypeEnum.Deposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
                                 bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                             Else
-                                bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                                bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                             End If
                             bDailyTrans.Amount = netAmt
                             bDailyTrans.AcNo = rowSI("DebitAcno")
@@ -419,7 +419,7 @@ Partial Public Class bStandingInstruction
                                         ElseIf BaseTypeCredit = BaseTypeEnum.LoanAccounts Then
                                             bDailyTrans.VoucherType = VoucherTypesEnum.vtfPAIDVoucher
                                         Else
-                                            bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                                            bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                                         End If
 
                                         Dim GLPalType As GLPLAccountNatureEnum
@@ -430,7 +430,7 @@ Partial Public Class bStandingInstruction
                                         If bDailyTrans.AcType = 1 Then
                                             GLPalType = gAccountNature(bDailyTrans.AcNo)
                                             If GLPalType = GLPLAccountNatureEnum.pnAccountPayableGL Then
-                                                bDailyTrans.VoucherType = VoucherTypesEnum.vtfDDVoucher
+                                                bDailyTrans.VoucherType = VoucherTypesEnum.DemandDraft
                                                 bDailyTrans.RemitDetails.Acno = bDailyTrans.AcNo
                                                 bDailyTrans.RemitDetails.AuthoriseSign1 = UserId
                                                 bDailyTrans.RemitDetails.AuthoriseSign2 = UserId
@@ -541,7 +541,7 @@ Partial Public Class bStandingInstruction
 
                                     ElseIf BaseTypeCredit = BaseTypeEnum.bstLockerSecurityAccount Then
                                         If bDailyTrans.Accounts.GetRecord(rowSI("CreditAcno"), 0, 0, 0, True, True) Then
-                                            bDailyTrans.VoucherType = VoucherTypesEnum.vtfCashVoucher
+                                            bDailyTrans.VoucherType = VoucherTypesEnum.CashVoucher
                                             bDailyTrans.TrnType = TransactionTypesEnum.ttfLockerReceipt
                                             bDailyTrans.Amount = netAmt
                                             bDailyTrans.AcNo = rowSI("CreditAcno")
@@ -705,7 +705,7 @@ Partial Public Class bStandingInstruction
                                     If BaseType = BaseTypeEnum.Deposit AndAlso strDebitDepositNature = "D" Then
                                         bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                                     Else
-                                        bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                                        bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                                     End If
                                     bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     If BaseType = BaseTypeEnum.Deposit AndAlso strDebitDepositNature = "D" Then
@@ -734,7 +734,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.Supervisor = UserId
                                     bDailyTrans.SystemGenerated = 1
                                     bDailyTrans.TrnProcessType = TransProcessEnum.SI
-                                    bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                                    bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                                     bDailyTrans.ServiceTaxVoucherInfo = rowSI("STSIChargesVoucherInfo") & ""
                                     bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
                                     AddRecToIncomeLekage(1, bDailyTrans.BranchCode, bDailyTrans.TrnDate, bDailyTrans.TrnAuto, rowSI("DebitAcno"), bDailyTrans.AcNo, bDailyTrans.CrDr, bDailyTrans.Particulars, ChargesEnum.chgSICharges, rowSI("SIChargesCode").ToString, rowSI("SICHGSubPatt").ToString, IIf(IsDBNull(rowSI("SysCalcSICharges")) = True, 0, rowSI("SysCalcSICharges")), bDailyTrans.Amount, Amount, 0)
@@ -806,7 +806,7 @@ GoForNextBlock:
                             bDailyTrans.CrDr = TransactionNatureEnum.tnfCredit
                             bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Unexecution Charges"
 
-                            bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                            bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                             bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)
 
                             bDailyTrans.Amount = rowSI("UnExecutionChg")
@@ -817,7 +817,7 @@ GoForNextBlock:
                             bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                             bDailyTrans.CrDr = TransactionNatureEnum.tnfDebit
                             bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Unexecution Charges"
-                            bDailyTrans.VoucherType = VoucherTypesEnum.vtfContra
+                            bDailyTrans.VoucherType = VoucherTypesEnum.ContraVoucher
                             bDailyTrans.ServiceTaxVoucherInfo = rowSI("STUnExecChgVoucherInfo") & ""
 
                             bDailyTrans.InsertUpdateRecord(DataUpdateEnum.Insert)

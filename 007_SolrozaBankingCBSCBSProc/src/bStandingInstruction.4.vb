@@ -476,7 +476,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 .AcNo = DebitAcno
                                 .TrnType = TransFieldTypeEnum.TrnTypeSICharges
                                 .BranchCode = BranchCode
-                                .VoucherType = VoucherTypesEnum.eTransferVoucher
+                                .VoucherType = VoucherTypesEnum.TransferVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.eSICreationCharges
                                 .TrnDate = FetchWorkingDate(BranchCode)
                                 .OperatorID = BatchSupervisor
@@ -502,7 +502,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                     .AcNo = SIChgPLAcNo
                                     .TrnType = TransFieldTypeEnum.TrnTypeSICharges
                                     .BranchCode = oTrans.BranchCode
-                                    .VoucherType = VoucherTypesEnum.eTransferVoucher
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                     .VoucherTakenFrom = ModuleTypesEnum.eSICreationCharges
                                     .TrnDate = oTrans.TrnDate
                                     .OperatorID = oTrans.OperatorID
@@ -558,7 +558,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.LedgerNumber = obj4.Accounts.Ledger
                                 obj4.CrDr = TransactionNatureEnum.Debit
                                 obj4.Particulars = "SI Creation Charges Against SI No " & Code
-                                obj4.VoucherType = VoucherTypesEnum.eTransferVoucher
+                                obj4.VoucherType = VoucherTypesEnum.TransferVoucher
                                 obj4.VoucherTakenFrom = ModuleTypesEnum.eSICreationCharges
                                 obj4.OperatorID = BatchSupervisor
                                 obj4.Supervisor = BatchSupervisor
@@ -587,7 +587,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.Particulars = "SI Creation Charges Against SI No " & Code
                                 obj4.TrnType = TransFieldTypeEnum.TrnTypeCharges
 
-                                obj4.VoucherType = VoucherTypesEnum.eTransferVoucher
+                                obj4.VoucherType = VoucherTypesEnum.TransferVoucher
                                 ' Only the credit leg carries the service tax voucher info.
                                 ' Appending "" turns a null column into an empty string.
                                 obj4.ServiceTaxVoucherInfo = dr("STCreatChgVoucherInfo") & ""

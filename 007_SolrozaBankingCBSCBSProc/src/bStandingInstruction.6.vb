@@ -383,7 +383,7 @@ Partial Public Class bStandingInstruction
                                 If drbase = EnumClass.BaseTypeEnum.Borrowings And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DEPOSITPAYMENT
                                 Else
-                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                                 End If
                                 objDailyTransactions.Amount = sngSiAmount
                                 objDailyTransactions.AcNo = CDbl(oRow("DebitAcno"))
@@ -434,7 +434,7 @@ Partial Public Class bStandingInstruction
                                             ElseIf Crbase = EnumClass.BaseTypeEnum.LoanAccounts Then
                                                 objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENTTOACCOUNT
                                             Else
-                                                objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                                                objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                                             End If
 
 
@@ -712,7 +712,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                             Select Case oRow("CreditTO")
                                                 Case EnumDebitTo.MTTT
-                                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.TT
+                                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DraftTelegraphicTransfer
                                                 Case EnumDebitTo.DemandDraft
                                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DDPO
                                                 Case EnumDebitTo.PayOrder
@@ -761,7 +761,7 @@ Partial Public Class bStandingInstruction
                                         If drbase = EnumClass.BaseTypeEnum.Borrowings AndAlso strSchNature = "D" Then
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DEPOSITPAYMENT
                                         Else
-                                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                                         End If
                                         objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                         If drbase = EnumClass.BaseTypeEnum.Borrowings AndAlso strSchNature = "D" Then
@@ -789,7 +789,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.Supervisor = UserId
                                         objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                         objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
-                                        objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                                        objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                                         objDailyTransactions.ServiceTaxVoucherInfo = oRow("STSIChargesVoucherInfo") & ""
                                         objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
@@ -867,7 +867,7 @@ EndLoop:
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
-                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                             objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                         If objDailyTransactions.Accounts.GetRecord(intBMAcntNoExec, Nothing, 0, 0, True, True) Then
@@ -879,7 +879,7 @@ EndLoop:
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
-                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENT
+                            objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                             objDailyTransactions.ServiceTaxVoucherInfo = oRow("STUnExecChgVoucherInfo") & ""
                             objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             objDailyTransactions.ServiceTaxVoucherInfo = ""

@@ -220,7 +220,7 @@ Public Class bSupple
                 .Supervisor = UserId
                 .SystemGenerated = 1
                 .VoucherTakenFrom = ModuleTypesEnum.TellerVoucher
-                .VoucherType = VoucherTypesEnum.Debit
+                .VoucherType = VoucherTypesEnum.DebitVoucher
                 .TrnProcessType = TransProcessEnum.OtherTransactions
                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .TransactionCode = BranchCode

@@ -522,7 +522,7 @@ Partial Public Class bTrnFixedDeposit
                 .TrnDate = FetchWorkingDate(BranchCode)
                 .TrnType = 3
                 .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.FdConversion
-                .VoucherType = Enums.EnumClass.VoucherTypesEnum.FdConversion
+                .VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDepositConversion
                 .BranchCode = BranchCode
                 .OperatorID = ConvOperator
                 ' ConvSupervisor is set by PassRejectConversion before this method runs. Calling

@@ -86,7 +86,7 @@ Partial Public Class bTrnFixedDeposit
                         .TrnDate = FetchWorkingDate(BranchCode)
                         .ValueDate = EffDate
                         .VoucherTakenFrom = ModuleTypesEnum.Savings
-                        .VoucherType = VoucherTypesEnum.CashCredit
+                        .VoucherType = VoucherTypesEnum.Cash_Credit_Voucher
 
                         ' Jumps past the fixed-deposit voucher type so the credit is posted as
                         ' a savings cash credit. The fields set from label AAA onward apply to

@@ -691,7 +691,7 @@ ExitProc:
                     .AcNo = r("GlPlAcNo")
                     .TrnDate = CDate(pApplyDate)
                     .Amount = r("DRVatAmount")
-                    .VoucherType = VoucherTypesEnum.JournalVouchear
+                    .VoucherType = VoucherTypesEnum.JournalVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.VAT
                     .OperatorID = pOpr
                     .Supervisor = pOpr

@@ -670,7 +670,7 @@ Public Class bbgreceive
 					.Amount = ReceiveAmount - Charges
 					.CrDr = 3 ' TransactionNatureEnum.Credit
 					.TrnType = EnumClass.TransactionTypeEnum.CLEARING
-					.VoucherType = EnumClass.VoucherTypesEnum.CONTRA
+					.VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
 					.VoucherTakenFrom = EnumClass.ModuleTypesEnum.frmBGReceive
 					.OperatorID = ReceiveSupervisor
 					.EntryNode = 1
@@ -715,7 +715,7 @@ Public Class bbgreceive
 					.CurrencyCode = objAccount.CurrencyCode
 					.Amount = ReceiveAmount
 					.CrDr = 6 ' TransactionNatureEnum.GLCredit
-					.VoucherType = EnumClass.VoucherTypesEnum.CONTRA
+					.VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
 					.Particulars = "BG Payment " & Acno & " Ref No:" & RefNo
 					.ServiceTaxVoucherInfo = ""
 					.TDBatchNumber = lBatchNumber
@@ -738,7 +738,7 @@ Public Class bbgreceive
 						.AcNo = objBGRecCtrl.ChargesPLAcno
 						.Amount = Charges
 						.CrDr = 3 'TransactionNatureEnum.Credit
-						.VoucherType = EnumClass.VoucherTypesEnum.CONTRA
+						.VoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
 						.Particulars = "BG Charges " & Acno & " Ref no:" & RefNo
 						.ServiceTaxVoucherInfo = ""
 						.TDBatchNumber = lBatchNumber

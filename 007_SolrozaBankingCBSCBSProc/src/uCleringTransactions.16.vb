@@ -24,7 +24,7 @@ Partial Public Class uCleringTransactions
                 .TrnDate = TrnDate
                 .TrnType = TrnType
                 .Amount = pChgAmt
-                .VoucherType = VoucherTypesEnum.vbTransferDebit
+                .VoucherType = VoucherTypesEnum.TransferDebit
                 .VoucherTakenFrom = ModuleTypesEnum.Pigmy
                 .ChequeDate = ChequeDate
                 .ChequeNumber = 0
@@ -222,7 +222,7 @@ Partial Public Class uCleringTransactions
                     ' disbursement marking below work on that slip's own account and amounts.
                     FillProperties()
 
-                    If mvarVoucherType = VoucherTypesEnum.vbLoanRecovery Then
+                    If mvarVoucherType = VoucherTypesEnum.LoanRecovery Then
                         setLoanRecValues()
                     End If
 
@@ -471,11 +471,11 @@ Partial Public Class uCleringTransactions
                         If bytIntIndtype = 1 Then
                             .VoucherType = VoucherTypesEnum.vbPartyInterest
                         ElseIf bytIntIndtype = 2 Then
-                            .VoucherType = VoucherTypesEnum.vbPanelInterest
+                            .VoucherType = VoucherTypesEnum.Penal_Interest
                         ElseIf bytIntIndtype = 3 Or bytIntIndtype = 5 Then
                             .VoucherType = VoucherTypesEnum.vbChargesEffect
                         Else
-                            .VoucherType = VoucherTypesEnum.vbTransferDebit
+                            .VoucherType = VoucherTypesEnum.TransferDebit
                         End If
                     ElseIf bytIntIndtype = 3 Or bytIntIndtype = 5 Then
                         If bytBaseType = ChargeBaseTypeEnum.TransactionBase Then

@@ -134,7 +134,7 @@ Partial Public Class uCleringTransactions
                                     .InstrumentStatus = IsVarTrue.IsVarFalse
                                     .ModuleType = ModuleTypesEnum.SBA_DDI
                                 End With
-                                objTo.VoucherType = VoucherTypesEnum.DD
+                                objTo.VoucherType = VoucherTypesEnum.DemandDraft
                             End If
                             dtbTo.Clear()
                             dtbTo.Rows.Clear()

@@ -144,7 +144,7 @@ Partial Public Class uCleringTransactions
 
                     ' These special-clearing voucher types get no charge calculation. The same
                     ' conditions at 232 and 244 keep them out of party charges and income leakage.
-                    If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Then
+                    If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Then
                     ElseIf mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuCreditAdvices And mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtCreditAdvices And UtilBillNo <> "" Then
                         Dim strUlcpVoucher() As String
                         ReDim strUlcpVoucher(3)
@@ -225,7 +225,7 @@ Partial Public Class uCleringTransactions
                         ' with an FDBookingAuto column.
                         Try
                             'That code was needed for RBI
-                            If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtFixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
+                            If VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
                                 Call New CBSData.dDepositBooking().UpdateFDBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
                             End If
                             If VoucherType = 1088 Then
@@ -245,7 +245,7 @@ Partial Public Class uCleringTransactions
                         vrTotValLcp = vrTotValLcp + Amount
 
                         'if special clearing then don't insert record to incomeLekage
-                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Then
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Then
                         Else
                             vrTotalChargesForParty = vrTotalChargesForParty + ReturnCharges + PostReturnCharges 'Day End Posting of non financial transactions
                         End If
@@ -257,13 +257,13 @@ Partial Public Class uCleringTransactions
                         CorrUpdateSuccess = DailyInsForPartyDrClgAmt_Return(bBaseType)  'Day End Utility
 
                         'if special clearing then don't insert record to incomeLekage
-                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtRDInstallmentPayable Then
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtRDInstallmentPayable Then
                         Else
 
                             ' FD, overdue FD closing, 1088 and 1089 vouchers skip charge posting
                             ' and income leakage entirely. They still run the linked-record
                             ' updates below.
-                            If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtFixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
+                            If VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
                                 GoTo LABBEL
                             End If
 
@@ -401,7 +401,7 @@ LABBEL:
                             End With
                         End If
 
-                        If (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ClearingModule Or mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuBills) And (mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtCreditBILLSBOBC Or mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtPayment) Then
+                        If (mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ClearingModule Or mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuBills) And (mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.vtCreditBILLSBOBC Or mvarVoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Then
 
                             oCCRec = New bOCCOBCReceive
                             With oCCRec

@@ -71,7 +71,7 @@ Partial Public Class uCleringTransactions
                         .DepositNumber = 1
                     End If
                     If VoucherType = 71 Or VoucherType = 51 Then
-                        .VoucherType = 1 'VoucherTypesEnum.Debit
+                        .VoucherType = 1 'VoucherTypesEnum.DebitVoucher
                     End If
                     '08 Aug 2005
 
@@ -242,16 +242,16 @@ Partial Public Class uCleringTransactions
                     .VoucherType = VoucherType
 
                     If VoucherType = 71 Or VoucherType = 51 Then
-                        .VoucherType = 1 'VoucherTypesEnum.Debit
+                        .VoucherType = 1 'VoucherTypesEnum.DebitVoucher
                     End If
 
                     '08 Aug 2005
                     If VoucherType = 1088 Then
-                        .VoucherType = 1 'VoucherTypesEnum.Debit
+                        .VoucherType = 1 'VoucherTypesEnum.DebitVoucher
 
                     End If
                     If VoucherType = 1089 Then
-                        .VoucherType = 1 'VoucherTypesEnum.Debit
+                        .VoucherType = 1 'VoucherTypesEnum.DebitVoucher
                     End If
 
                     .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
@@ -290,7 +290,7 @@ Partial Public Class uCleringTransactions
                     If DwsChargesAcno > 0 Then
                         .AcNo = DwsChargesAcno
                         .CrDr = 3
-                        .VoucherType = VoucherTypesEnum.Debit
+                        .VoucherType = VoucherTypesEnum.DebitVoucher
                         .EntryTime = Now
                         .AuthorisationTime = Now
 
@@ -390,7 +390,7 @@ Partial Public Class uCleringTransactions
                         .TrnDate = FetchWorkingDate(BranchCode)
                         .AcNo = OGLACcity
                         .Amount = crTotalRtnClgAmt
-                        .VoucherType = VoucherTypesEnum.Debit
+                        .VoucherType = VoucherTypesEnum.DebitVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                         .TrnType = TrnTypesEnum.CashPayment
                         .CrDr = 2
@@ -449,7 +449,7 @@ Partial Public Class uCleringTransactions
                 ' crTotalRtnChgAmt is an Object converted on assignment under Option Strict Off. A
                 ' value that cannot convert to a number throws and is rethrown through LANVOVEXError.
                 .Amount = crTotalRtnChgAmt
-                .VoucherType = VoucherTypesEnum.Debit
+                .VoucherType = VoucherTypesEnum.DebitVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
                 .TrnType = 15
                 .CrDr = 3

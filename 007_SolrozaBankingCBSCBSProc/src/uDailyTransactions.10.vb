@@ -184,7 +184,7 @@ Partial Public Class uDailyTransactions
         Dim bRetStatus As Boolean
         Try
 
-            If (VoucherType = VoucherTypesEnum.MT Or VoucherType = VoucherTypesEnum.TT) Then
+            If (VoucherType = VoucherTypesEnum.Telegraphic Or VoucherType = VoucherTypesEnum.DraftTelegraphicTransfer) Then
                 If (TrnProcessType = TransProcessEnum.TransInserted Or TrnProcessType = TransProcessEnum.TransGenVchNo) And PostOffLine = False Then
                     ' Only CrDr values 1 to 3 store remit details.
                     If (CrDr >= 1 And CrDr <= 3) Then
@@ -197,7 +197,7 @@ Partial Public Class uDailyTransactions
                             .TrnDate = TrnDate
                             ' MT and TT share the remit details record; SUBTRCODE tells them
                             ' apart.
-                            .SUBTRCODE = IIf(VoucherType = VoucherTypesEnum.MT, "MT", "TT")
+                            .SUBTRCODE = IIf(VoucherType = VoucherTypesEnum.Telegraphic, "MT", "TT")
                             bRetStatus = .InsertUpdateRecord(UpdateMode)
                             If bRetStatus = False Then
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0167") & "|"
@@ -264,7 +264,7 @@ Partial Public Class uDailyTransactions
             Else
                 ' A cheque number of 0 means no cheque, and manual offline transactions are not
                 ' marked.
-                If (VoucherType = 1 Or VoucherType = 1050 Or VoucherType = 1074 Or VoucherType = VoucherTypesEnum.MT Or VoucherType = VoucherTypesEnum.TT _
+                If (VoucherType = 1 Or VoucherType = 1050 Or VoucherType = 1074 Or VoucherType = VoucherTypesEnum.Telegraphic Or VoucherType = VoucherTypesEnum.DraftTelegraphicTransfer _
                 Or VoucherType = 3) And ChequeNumber <> 0 And mvarOffLineInd <> OffLineIndEnum.TransactionMannual Then
                     'Mark the cheque as PAID
                     If ChequeBook Is Nothing Then

@@ -220,7 +220,7 @@ Partial Public Class uDailyTransactions
             mvarRefBranchName = ""
             GetRemitDetails = True
             If VoucherType = VoucherTypesEnum.DraftGenerationTrn Or VoucherType = VoucherTypesEnum.DraftTrn Or _
-                VoucherType = VoucherTypesEnum.DraftPaymentTrn Or VoucherType = VoucherTypesEnum.TravellersCheque Or _
+                VoucherType = VoucherTypesEnum.DraftPayment Or VoucherType = VoucherTypesEnum.TravellersCheque Or _
                 VoucherType = VoucherTypesEnum.BCTCTrn Then
 
                 If RemitDetails Is Nothing Then RemitDetails = New bTrnRemitDetails
@@ -232,7 +232,7 @@ Partial Public Class uDailyTransactions
                     ' RemitDetails.InstrumentNumber, so it runs only after a successful
                     ' remittance load.
                     If GetRemitDetails = False Then Exit Function
-                    If mvarVoucherType = VoucherTypesEnum.DraftGenerationTrn Or mvarVoucherType = VoucherTypesEnum.DraftPaymentTrn Or mvarVoucherType = VoucherTypesEnum.TravellersCheque Then
+                    If mvarVoucherType = VoucherTypesEnum.DraftGenerationTrn Or mvarVoucherType = VoucherTypesEnum.DraftPayment Or mvarVoucherType = VoucherTypesEnum.TravellersCheque Then
 
                         FillAutho1and2Name()
                         FillDraftRelatedProperties()

@@ -59,7 +59,7 @@ Partial Public Class uDailyTransactions
                 If (TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
                 And _
                     (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
-                    If (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then
+                    If (mvarVoucherType = VoucherTypesEnum.RecoveryLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then
                         'and voucher is recover loan for direct transfer
                         If Not VoucherTakenFrom = ModuleTypesEnum.LoansAndAdvances And mvarBranchCode = mvarTransactionCode Then _
                         UpdateAccounts = AddNewDeposit(False, False)
@@ -70,7 +70,7 @@ Partial Public Class uDailyTransactions
                         UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     End If
                 ElseIf (TrnProcessType = TransProcessEnum.TransInComplete) And (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
-                    If (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then _
+                    If (mvarVoucherType = VoucherTypesEnum.RecoveryLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then _
                     If VoucherTakenFrom <> ModuleTypesEnum.LoansAndAdvances Then UpdateAccounts = AddNewDeposit(False, False)
                 End If
             End If
@@ -85,7 +85,7 @@ Partial Public Class uDailyTransactions
                 If TrnProcessType = TransProcessEnum.Rejected And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     ' Rejection only closes the deposit for recovery-loan vouchers whose nature
                     ' value is below 4. Other rejections leave balances as they are.
-                    If mvarCrDr < 4 And (mvarVoucherType = VoucherTypesEnum.RecoverLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then UpdateAccounts = objTrans.MarkDepositAsClosed(mvarAcNo, mvarDepositNumber)
+                    If mvarCrDr < 4 And (mvarVoucherType = VoucherTypesEnum.RecoveryLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then UpdateAccounts = objTrans.MarkDepositAsClosed(mvarAcNo, mvarDepositNumber)
                 End If
                 If TrnProcessType = TransProcessEnum.Deletion And Not mvarOffLineInd = OffLineIndEnum.OffLine Or PostOffLine Then
                     ' Deletions with TrnType 26 or above, or VoucherType 1011 or 1012, report
@@ -94,8 +94,8 @@ Partial Public Class uDailyTransactions
                     UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     'DD,PO,TR,TB,MT cheque deletions in savings bank F7 account 
                     If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And GetBankNature() <> BankNature.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
-                        If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
-                        If VoucherType = VoucherTypesEnum.PayOrders Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
+                        If VoucherType = VoucherTypesEnum.DemandDraft Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
+                        If VoucherType = VoucherTypesEnum.PayOrder Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         ' Every deletion that reaches this line already meets this test, so
                         ' indicator 3 is always applied here. Drafts and pay orders also get 1 or
                         ' 2 from the lines above.
@@ -104,9 +104,9 @@ Partial Public Class uDailyTransactions
 
                     'DD,PO,TR cheque deletions in int sb2 account banks only.
                     If TrnProcessType = TransProcessEnum.Deletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
-                        If VoucherType = VoucherTypesEnum.DemandDrafts Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
-                        If VoucherType = VoucherTypesEnum.PayOrders Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
-                        If VoucherType = VoucherTypesEnum.Transfer Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3)
+                        If VoucherType = VoucherTypesEnum.DemandDraft Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
+                        If VoucherType = VoucherTypesEnum.PayOrder Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
+                        If VoucherType = VoucherTypesEnum.TransferVoucher Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3)
                     End If
                 End If
             End If
@@ -196,7 +196,7 @@ Partial Public Class uDailyTransactions
 
                     Case BaseTypeEnum.Cash 'Not updating any balances for the cash on hand.
                         Select Case VoucherType
-                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
+                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoveryLoans
                                 ' The colon keeps both statements under the If, so the early exit
                                 ' happens only after a failed AddNewDeposit.
                                 If VoucherTakenFrom <> ModuleTypesEnum.LoansAndAdvances Then UpdateAccountsInsertModeAuthorised = AddNewDeposit(False, False) : If UpdateAccountsInsertModeAuthorised = False Then Exit Function
@@ -237,7 +237,7 @@ Partial Public Class uDailyTransactions
 
                     Case BaseTypeEnum.Cash
                         Select Case VoucherType
-                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
+                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoveryLoans
                                 ' Only recovery-loan vouchers not raised from the loans module
                                 ' create a deposit. Other cash vouchers change nothing.
                                 If VoucherTakenFrom <> ModuleTypesEnum.LoansAndAdvances Then UpdateAccountsInsertModeUnAuthorised = AddNewDeposit(False, False) : If UpdateAccountsInsertModeUnAuthorised = False Then Exit Function
@@ -305,7 +305,7 @@ Partial Public Class uDailyTransactions
                                 Select Case CrDr
                                     Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
                                         Select Case VoucherType
-                                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
+                                            Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoveryLoans
                                                 ' The deposit record is saved again when a cash
                                                 ' recovery-loan credit is edited. A failed save
                                                 ' raises Trn0245, which the Catch below rethrows.
@@ -454,7 +454,7 @@ Partial Public Class uDailyTransactions
                         Select Case CrDr
                             Case TransactionNatureEnum.Cash, TransactionNatureEnum.Local, TransactionNatureEnum.Credit
                                 Select Case VoucherType
-                                    Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoverLoans
+                                    Case VoucherTypesEnum.RecoveryLoans, VoucherTypesEnum.RecoveryLoans
                                         .DepositMaster.Status = CShort(DepositMastStatusEnum.Rejected)
                                         UpdateAccountsUpdateModeReject = .DepositMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                                         If UpdateAccountsUpdateModeReject = False Then

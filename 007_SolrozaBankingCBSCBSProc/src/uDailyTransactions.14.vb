@@ -173,7 +173,7 @@ LANVOVEXExit:
             IsValidForMultipleWithDr = True
             ' Set on this instance before the account and debit checks below, which run against
             ' the instance's properties.
-            VoucherType = EnumClass.VoucherTypesEnum.CASH
+            VoucherType = EnumClass.VoucherTypesEnum.CashVoucher
             VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE
             CrDr = EnumClass.TransactionNatureEnum.Debit
             ErrorStr = ""

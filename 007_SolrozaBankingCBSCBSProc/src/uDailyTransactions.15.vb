@@ -220,7 +220,7 @@ Partial Public Class uDailyTransactions
             Else
                 ochgDailyTr.Particulars &= ",against Trans# " & pAgstAutoNo
             End If
-            ochgDailyTr.VoucherType = VoucherTypesEnum.Transfer
+            ochgDailyTr.VoucherType = VoucherTypesEnum.TransferVoucher
             ochgDailyTr.VoucherTakenFrom = ModuleTypesEnum.DailyTransactions
             ochgDailyTr.TrnProcessType = TransProcessEnum.TransferVoucher
             ochgDailyTr.Status = 0

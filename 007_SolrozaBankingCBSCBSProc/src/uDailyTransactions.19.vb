@@ -340,7 +340,7 @@ Partial Public Class uDailyTransactions
         Try
             objUsrBr = New bUsers
             IsValidAutho1_2 = True
-            If (mvarVoucherType = EnumClass.VoucherTypesEnum.BCPO Or mvarVoucherType = EnumClass.VoucherTypesEnum.DD) Then
+            If (mvarVoucherType = EnumClass.VoucherTypesEnum.BCPO Or mvarVoucherType = EnumClass.VoucherTypesEnum.DemandDraft) Then
                 If (mvarCrDr <= EnumClass.TransactionNatureEnum.CORRECTIONCR) Then
                     If RemitDetails.AuthoriseSign1 > 0 Then
                         If objUsrBr.GetRecord(RemitDetails.AuthoriseSign1) Then

@@ -29,7 +29,7 @@ Partial Public Class uDailyTransactions
             ' On entry, the locker line is stamped with this transaction's account, branch, auto
             ' number and date so that reversal and deletion can find it later by branch, date and
             ' auto number.
-            If mvarVoucherType = VoucherTypesEnum.vtLocker And TrnProcessType = TransProcessEnum.Entry _
+            If mvarVoucherType = VoucherTypesEnum.Locker And TrnProcessType = TransProcessEnum.Entry _
                 And PostOffLine = False Then
                 If LockerDetails Is Nothing Then
                     LockerDetails = New bTrnLocker
@@ -51,7 +51,7 @@ Partial Public Class uDailyTransactions
             ' VB's And binds tighter than Or, so this reads as locker voucher And ((DayClosing And
             ' Not offline) Or PostOffLine). A posted off-line entry updates rent even outside day
             ' closing.
-            If mvarVoucherType = VoucherTypesEnum.vtLocker And (TrnProcessType = TransProcessEnum.DayClosing _
+            If mvarVoucherType = VoucherTypesEnum.Locker And (TrnProcessType = TransProcessEnum.DayClosing _
                 And Not mvarOffLineInd = OffLineIndEnum.igOffLine Or PostOffLine = True) Then
 
                 oLocker = New bLocker()
@@ -86,7 +86,7 @@ Partial Public Class uDailyTransactions
 
             ' A reversal removes only the locker line. The rent already added at day closing is
             ' left as it is.
-            If mvarVoucherType = VoucherTypesEnum.vtLocker And TrnProcessType = TransProcessEnum.Reversal Then
+            If mvarVoucherType = VoucherTypesEnum.Locker And TrnProcessType = TransProcessEnum.Reversal Then
                 objTrnLocker = New dTrnLocker
                 rsTrnLocker = objTrnLocker.GetRecord(BranchCode, TrnDate, Auto_Renamed, "")
 
@@ -96,7 +96,7 @@ Partial Public Class uDailyTransactions
                 End If
             End If
 
-            If mvarVoucherType = VoucherTypesEnum.vtLocker And TrnProcessType = TransProcessEnum.Deletion Then
+            If mvarVoucherType = VoucherTypesEnum.Locker And TrnProcessType = TransProcessEnum.Deletion Then
                 objTrnLocker = New dTrnLocker
                 rsTrnLocker = objTrnLocker.GetRecord(BranchCode, TrnDate, Auto_Renamed, "")
                 If rsTrnLocker.Rows.Count <> 0 Then
@@ -495,7 +495,7 @@ Exit_fun:
             Amount = ocrRec
             EntryNode = lgEntryNode
             Operator_Renamed = lgOpr
-            VoucherType = VoucherTypesEnum.vtOthers
+            VoucherType = VoucherTypesEnum.OTHERSVOUCHER
             VoucherTakenFrom = ModuleTypesEnum.TRANSACTIONMODULE
             ' ValueDate carries the back-dated effective date, while TrnDate is always today's
             ' working date.

@@ -65,7 +65,7 @@ Partial Public Class uDailyTransactions
                 'UPGRADE_WARNING: Couldn't resolve default property of object arrData(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
                 Particulars = Mid(arrData(counter), 37, 30)
                 TrnType = CShort(CType(EnumClass.TransactionTypeEnum.Cash_Coupon, Integer))
-                VoucherType = CType(EnumClass.VoucherTypesEnum.Cash, EnumClass.VoucherTypesEnum)
+                VoucherType = CType(EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.VoucherTypesEnum)
                 VoucherTakenFrom = CType(EnumClass.ModuleTypesEnum.ChequeTransferwithoutCBS, EnumClass.ModuleTypesEnum)
                 Operator_Renamed = iOpr
                 EntryNode = CShort(lgEntryNode)

@@ -336,7 +336,7 @@ Partial Public Class uDailyTransactions
                                 .Principle -= Val(SplitAcInfo(2))
                             End With
                             ReverseDisbEffectsInSchd(Me.AcNo, Me.Amount)
-                        ElseIf VoucherType = VoucherTypesEnum.LoanDisbursement Then
+                        ElseIf VoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                             With Me.Accounts.LoanDetails
                                 .Principle += Val(SplitAcInfo(2))
                                 .LastDisbDate = TrnDate
@@ -359,7 +359,7 @@ Partial Public Class uDailyTransactions
                             .DailyAuto = Auto_Renamed
                             ' Principle is set on the new row only for a disbursement. The Rec
                             ' fields are always taken from fields 3 to 6.
-                            If VoucherType = VoucherTypesEnum.LoanDisbursement Then
+                            If VoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                                 .Principle = Val(SplitAcInfo(2))
                             End If
 

@@ -18,7 +18,7 @@ Partial Public Class uDailyTransactions
             Else
                 If (VoucherType = VoucherTypesEnum.ReceiptLoanRepay Or _
                     VoucherType = VoucherTypesEnum.LoanByCashTransfer Or _
-                    VoucherType = VoucherTypesEnum.LoanCharges) And _
+                    VoucherType = VoucherTypesEnum.LoanChargesVoucher) And _
                     TrnType <> 23 Then
 
                     MyTrnLoanObj = New bTrnLoanDetails
@@ -34,7 +34,7 @@ Partial Public Class uDailyTransactions
                                 .Principle = Amount
                             End If
 
-                            If (VoucherType = VoucherTypesEnum.LoanCharges) Then
+                            If (VoucherType = VoucherTypesEnum.LoanChargesVoucher) Then
                                 .DueCharges = Amount
                             End If
                         End If
@@ -75,7 +75,7 @@ Partial Public Class uDailyTransactions
                                     Case VoucherTypesEnum.LoanByCashTransfer
                                         Accounts.LoanDetails.Principle = Accounts.LoanDetails.Principle + Amount
                                         Accounts.LoanDetails.LastDisbDate = TrnDate
-                                    Case VoucherTypesEnum.LoanCharges
+                                    Case VoucherTypesEnum.LoanChargesVoucher
                                         Accounts.LoanDetails.DueCharges = Accounts.LoanDetails.DueCharges + Amount
                                 End Select
                             End If
@@ -429,7 +429,7 @@ Partial Public Class uDailyTransactions
                     BranchCode = lgBranchId
                     TrnDate = OrgTrnDate
 
-                    VoucherType = VoucherTypesEnum.Contra
+                    VoucherType = VoucherTypesEnum.ContraVoucher
                     VoucherTakenFrom = ModuleTypesEnum.FinAccounting
                     CrDr = IIf(CrAmt = 1, TransactionNatureEnum.Debit, TransactionNatureEnum.Credit)
                     Amount = Math.Abs(crTrnAmt)

@@ -313,7 +313,7 @@ Partial Public Class uDailyTransactions
                             objDisbSchd.UpdateUsedAmountInSchd(AcNo, mvarTrnDate, mvarAmount)
                         End If
 
-                        If VoucherType = VoucherTypesEnum.LoanDisbursement Then
+                        If VoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
 
                             ' At this bank nature the service charge was part of the disbursed
                             ' principal, so both are reversed. Amount 50000 with mSerChgAmt 500

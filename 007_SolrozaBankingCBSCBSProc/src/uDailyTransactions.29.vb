@@ -41,7 +41,7 @@ Partial Public Class uDailyTransactions
                 If objTrans Is Nothing Then
                     objTrans = New dDailytransactions
                 End If
-                If mvarVoucherType = VoucherTypesEnum.cLoanDisbursement Then
+                If mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                     If strBankType = BankNatureEnum.StateCooperative And mvarServicechgAmt <> 0 Then
                         servicechgAmount = mvarAmount + mvarServicechgAmt
                     Else
@@ -60,7 +60,7 @@ Partial Public Class uDailyTransactions
                 InstallmentType = IIf(IsDBNull(rsLoanDetails.Rows(0).Item("InstallmentType")), 0, rsLoanDetails.Rows(0).Item("InstallmentType"))
                 DueInstalment = IIf(IsDBNull(rsLoanDetails.Rows(0).Item("DueInstalment")), 0, rsLoanDetails.Rows(0).Item("DueInstalment"))
                 'Update Loan Master
-                If mvarVoucherType = VoucherTypesEnum.cLoanDisbursement And mvarCrDr > TransactionNatureEnum.Debit Then
+                If mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher And mvarCrDr > TransactionNatureEnum.Debit Then
 
                     ' If the master has no principal yet and the account type has a nonzero
                     ' BankingMethod, Principle is seeded from DuePrinciple before this
@@ -168,7 +168,7 @@ Partial Public Class uDailyTransactions
                     'Loan Disbursment
                 End If
                 ' This runs for every disbursement voucher, whatever mvarCrDr is.
-                If mvarVoucherType = VoucherTypesEnum.cLoanDisbursement Then
+                If mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                     blnReturnedValue = UpdateDisbursementSchedule()
                 End If
 

@@ -155,7 +155,7 @@ Partial Public Class uDailyTransactions
                         GetLockerTrnDetails(dt)
 
                         If VoucherType = Enums.EnumClass.VoucherTypesEnum.SalaryDisbursalVoucher Then GetGovtDetails(dt)
-                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.Others Then
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.OTHERSVOUCHER Then
                             GetUtilityDetails(dt)
                         End If
 

@@ -173,7 +173,7 @@ Partial Public Class uDailyTransactions
                                 objDisbSchd.ReverseUsedAmtInSchd(mvarAcNo, mvarTrnDate, mvarAmount)
                             End With
                         Else        'Regular LoanRepayment
-                            If mvarVoucherType = VoucherTypesEnum.LoanRepay Then
+                            If mvarVoucherType = VoucherTypesEnum.LoanRepayment Then
 
                                 With rsTmp
                                     rsTmp.Rows(0)("RecPrinciple") = IIf(IsDBNull(rsTmp.Rows(0)("RecPrinciple")), 0, rsTmp.Rows(0)("RecPrinciple")) + mvarLoanRecPrinciple
@@ -194,7 +194,7 @@ Partial Public Class uDailyTransactions
                             End If
                         End If
 
-                        If mvarVoucherType = VoucherTypesEnum.LoanRepay Or mvarVoucherType = VoucherTypesEnum.LoanRepayRev Then
+                        If mvarVoucherType = VoucherTypesEnum.LoanRepayment Or mvarVoucherType = VoucherTypesEnum.LoanRepayRev Then
                             ' A zero instalment amount would make the divisions below divide by
                             ' zero, so PaidInstalment is then left unchanged.
                             If curPrincipleInst <> 0 Then     'Update PaidInstalment
@@ -227,7 +227,7 @@ Partial Public Class uDailyTransactions
                             End If
                         End If
 
-                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursementRev Then
+                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursementReversal Then
                             With rsTmp
                                 rsTmp.Rows(0)("Principle") = IIf(IsDBNull(rsTmp.Rows(0)("Principle")), 0, rsTmp.Rows(0)("Principle")) - Val(arrVoucherLines(2))
                             End With
@@ -235,7 +235,7 @@ Partial Public Class uDailyTransactions
                             'Reverse in Schedule
                             ReverseDisbEffectsInSchd(mvarAcNo, mvarAmount)
 
-                        ElseIf mvarVoucherType = VoucherTypesEnum.LoanDisbursement Then
+                        ElseIf mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                             With rsTmp
                                 rsTmp.Rows(0)("Principle") = IIf(IsDBNull(rsTmp.Rows(0)("Principle")), 0, rsTmp.Rows(0)("Principle")) + Val(arrVoucherLines(2))
 
@@ -249,7 +249,7 @@ Partial Public Class uDailyTransactions
 
                         curTotPrincPayable = 0
 
-                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursement Then
+                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                             curTotPrincPayable = Val(arrVoucherLines(2))
                         End If
                         ' These overwrite whatever the voucher branches set, so the entries below
@@ -259,7 +259,7 @@ Partial Public Class uDailyTransactions
                         curTotPenalPayable = Val(arrVoucherLines(5))
                         curTotInterestPayable = Val(arrVoucherLines(6))
 
-                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursementRev Or mvarVoucherType = VoucherTypesEnum.LoanRepayRev Then
+                        If mvarVoucherType = VoucherTypesEnum.LoanDisbursementReversal Or mvarVoucherType = VoucherTypesEnum.LoanRepayRev Then
 
                             bResult = objTrans.MarkTrnLoanDetailsStatus(CDate(arrVoucherLines(0)), Val(arrVoucherLines(1)), mvarBranchCode)
                             If (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA" Then

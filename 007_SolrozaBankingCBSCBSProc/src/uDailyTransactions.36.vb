@@ -126,7 +126,7 @@ Partial Public Class uDailyTransactions
                         End If
 
                         '3.5 Assign Voucher Type and Voucher Taken from.
-                        Me.mvarVoucherType = VoucherTypesEnum.Cash
+                        Me.mvarVoucherType = VoucherTypesEnum.CashVoucher
                         Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
 
                         '3.6 Reverse the Transaction for Ho Account.
@@ -234,7 +234,7 @@ Partial Public Class uDailyTransactions
                                 Me.TrnProcessType = TransProcessEnum.Transaction_Cancel
                             End If
 
-                            If Me._BankNature = BankNatureEnum.CreditBank And Me.mvarVoucherType = VoucherTypesEnum.Transfer And Me.mvarBranchCode <> Me.mvarTransactionCode Then
+                            If Me._BankNature = BankNatureEnum.CreditBank And Me.mvarVoucherType = VoucherTypesEnum.TransferVoucher And Me.mvarBranchCode <> Me.mvarTransactionCode Then
                                 FundsTrf = 1
                             End If
 
@@ -321,7 +321,7 @@ Partial Public Class uDailyTransactions
                         End If
 
                         '2.3.3 Assign Voucher Type ASSIGNED
-                        Me.mvarVoucherType = VoucherTypesEnum.Cash
+                        Me.mvarVoucherType = VoucherTypesEnum.CashVoucher
                         Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
                         If pintOrgCrDr = TransactionNatureEnum.Credit Or pintOrgCrDr = TransactionNatureEnum.Deposit Then
                             Me.mvarCrDr = TransactionNatureEnum.Withdrawal
@@ -488,7 +488,7 @@ Partial Public Class uDailyTransactions
                                     Dim plgPtrCommAcno As Double
                                     plgPtrCommAcno = GetPtrCommissionPLAcno(Me.mvarCurrencyCode)
                                     If plgPtrCommAcno > 0 Then
-                                        GeneratePointerCommEntry(plgPtrCommAcno, pTrnHostBr, Me.mvarTrnDate, TransactionNatureEnum.Credit, TransactionTypeEnum.Credit, PointerCommissionAmount, plgScrollID, pTDBatchNo, pEntryNode, pOpr, Me.mvarCurrencyCode, VoucherTypesEnum.Cash, ModuleTypesEnum.O_Cash, "Pointer Commission Entry")
+                                        GeneratePointerCommEntry(plgPtrCommAcno, pTrnHostBr, Me.mvarTrnDate, TransactionNatureEnum.Credit, TransactionTypeEnum.Credit, PointerCommissionAmount, plgScrollID, pTDBatchNo, pEntryNode, pOpr, Me.mvarCurrencyCode, VoucherTypesEnum.CashVoucher, ModuleTypesEnum.O_Cash, "Pointer Commission Entry")
                                     End If
 
 
@@ -521,7 +521,7 @@ Partial Public Class uDailyTransactions
                                     Else
                                         Me.mvarCrDr = TransactionNatureEnum.Withdrawal
                                     End If
-                                    Me.mvarVoucherType = VoucherTypesEnum.Cash
+                                    Me.mvarVoucherType = VoucherTypesEnum.CashVoucher
                                     Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
 
                                     Me.mvarTransactionCode = pTrnHostBr
@@ -549,7 +549,7 @@ Partial Public Class uDailyTransactions
                                             Me.mvarCrDr = TransactionNatureEnum.Credit
                                         End If
                                         Me.mvarTransactionCode = pTrnHostBr
-                                        Me.mvarVoucherType = VoucherTypesEnum.Cash
+                                        Me.mvarVoucherType = VoucherTypesEnum.CashVoucher
                                         Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
 
                                         Me.TrnProcessType = TransProcessEnum.Authorisation

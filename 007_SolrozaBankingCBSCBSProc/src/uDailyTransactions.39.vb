@@ -519,7 +519,7 @@ Partial Public Class uDailyTransactions
                 .AcNo = pSubsidyGLAccount
 
                 .CrDr = EnumClass.TransactionNatureEnum.DebitByCheque
-                .VoucherType = EnumClass.VoucherTypesEnum.Cash
+                .VoucherType = EnumClass.VoucherTypesEnum.CashVoucher
                 .InsertUpdateRecord()
 
                 ' A separate instance passes the batch with this instance's supervisor and

@@ -289,7 +289,7 @@ Partial Public Class uDailyTransactions
                         mvarCrDr = intCrDr
                         mvarTrnType = TransactionTypesEnum.InterBranch
 
-                        mvarVoucherType = VoucherTypesEnum.Contra
+                        mvarVoucherType = VoucherTypesEnum.ContraVoucher
                         mvarVoucherTakenFrom = lngVchTaken
                         mvarOperator = lngOperator
                         mvarSupervisor = lngInterODSupervisor
@@ -901,12 +901,12 @@ Partial Public Class uDailyTransactions
 
                     If mvarBaseType = BaseTypeEnum.LoanAccounts And TrnProcessType = TransProcessEnum.CoinTran Then
 
-                        If (mvarVoucherType = VoucherTypesEnum.LoanDisbursement Or _
+                        If (mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Or _
                                 mvarVoucherType = VoucherTypesEnum.LoanRecovery Or _
                                 mvarVoucherType = VoucherTypesEnum.LoanDisbursementMortgage) And Not mvarTrnType = TransactionTypesEnum.LoanRev Then
                             'TRANSACTIONS NOT NEEDED TO BE UPDATED IF LOAN ACTRANSFER CREDIT SIDE TRNS BASE TYPE IS L THROUGH D/T SCREEN
 
-                            If Not mvarLoanBreakUpDetails = "" And mvarVoucherType = VoucherTypesEnum.LoanDisbursement Then
+                            If Not mvarLoanBreakUpDetails = "" And mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
                                 Dim ArrVar 'Split Assetdata with |
                                 Dim arrAccSplit 'Split Data for Primary key
 

@@ -244,7 +244,7 @@ Partial Public Class uDailyTransactions
                 mvarAmount = pAmount
                 mvarTrnType = EnumClass.TrxType.GL_AC_NO_CASH_TRN
                 mvarParticulars = pParticulars & GetBusinessMessage(BusinessResource.TransResource, "Trn0466")
-                mvarVoucherType = EnumClass.VoucherTypesEnum.Transfer
+                mvarVoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                 mvarVoucherTakenFrom = pOrgVchTakenFrom
                 mvarCrDr = EnumClass.CrDrEnum.Credit
                 mvarScrollID = plgScrollID

@@ -125,7 +125,7 @@ Partial Public Class uDailyTransactions
                 .TrnType = 3
                 .TrnProcessType = TransProcessEnum.TransTypeBalancing
                 .VoucherTakenFrom = ModuleTypesEnum.Deposit_Transaction
-                .VoucherType = VoucherTypesEnum.Voucher_Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
                 .EntryNode = Me.mvarAuthorisationNode
                 ' Entry and authorisation are stamped together with the supervisor as operator.
                 ' The voucher is inserted already authorised through EntryAuthorisation.
@@ -208,7 +208,7 @@ Partial Public Class uDailyTransactions
                 .TrnType = 3
                 .TrnProcessType = TransProcessEnum.TransTypeBalancing
                 .VoucherTakenFrom = ModuleTypesEnum.Deposit_Transaction
-                .VoucherType = VoucherTypesEnum.Voucher_Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
                 .EntryNode = Me.mvarAuthorisationNode
                 .EntryTime = System.DateTime.Now
                 .OperatorID = Me.mvarSupervisor
@@ -360,7 +360,7 @@ Partial Public Class uDailyTransactions
                                     .CrDr = TransactionNatureEnum.Credit
                                     .DepositNumber = 0
                                     .VoucherTakenFrom = ModuleTypesEnum.Daily_transfer
-                                    .VoucherType = VoucherTypesEnum.Voucher_Transfer
+                                    .VoucherType = VoucherTypesEnum.TransferVoucher
                                     .Particulars = "Service Charges For Loan A/c " & mvarAcNo & " @ " & LnSerChgPer & "% "
 
                                     If .IsValid = False Then
@@ -504,7 +504,7 @@ Partial Public Class uDailyTransactions
                     .TrnType = 3
                 End If
                 .Particulars = "Locker Penal PL Voucher Against Trans# " & Me.Auto_Renamed & "  " & LockerDetails.LockerType & " - " & LockerDetails.LockerNumber
-                .VoucherType = VoucherTypesEnum.Voucher_Transfer
+                .VoucherType = VoucherTypesEnum.TransferVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.Sanchay_Transaction
                 .TrnProcessType = TransProcessEnum.TransTypeBalancing
                 .CrDr = Me.CrDr
@@ -592,7 +592,7 @@ Partial Public Class uDailyTransactions
 
                 .TrnType = 15
                 .Particulars = "Utility Charges Voucher Against Trans# " & Me.Auto_Renamed
-                .VoucherType = VoucherTypesEnum.Voucher_Journal
+                .VoucherType = VoucherTypesEnum.JournalVoucher
                 .TrnProcessType = TransProcessEnum.TransTypeBalancing
                 .Authorised = 1
                 .DenominationFlag = 0

@@ -129,7 +129,7 @@ IsValidErr:
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0008") & "|"
 				isValidGeneral = False
 			End If
-			If VoucherType = Enums.EnumClass.VoucherTypesEnum.cNotSet Then
+			If VoucherType = Enums.EnumClass.VoucherTypesEnum.NotSet Then
 				ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0009") & "|"
 				isValidGeneral = False
 			End If
@@ -144,7 +144,7 @@ IsValidErr:
 			MaxPANAmtForCashDeposit = objBankParameters.PANCashAmount
 
 			' IsPANNoReqd is only ever set to True here and is not cleared by this method.
-			If CrDr = Enums.EnumClass.TransactionNatureEnum.Cash And VoucherType = Enums.EnumClass.VoucherTypesEnum.cCRVoucher Then
+			If CrDr = Enums.EnumClass.TransactionNatureEnum.Cash And VoucherType = Enums.EnumClass.VoucherTypesEnum.CreditVoucher Then
 				If TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry Then
 					If objBankParameters.PANNoRequired = Enums.EnumClass.YesNoEnum.Yes Then
 						IsPANNoReqd = True

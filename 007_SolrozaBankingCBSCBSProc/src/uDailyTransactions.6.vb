@@ -180,7 +180,7 @@ Partial Public Class uDailyTransactions
                         ' transfer debit 5.
                         Case 1
                             Select Case VoucherType
-                                Case VoucherTypesEnum.CashReceipt
+                                Case VoucherTypesEnum.CashReceiptVoucher
                                     If Not (.GLPL.AccountNature = 6) Then
                                         isValid = False
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0034") & "|"
@@ -195,7 +195,7 @@ Partial Public Class uDailyTransactions
                                         isValid = False
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0036") & "|"
                                     End If
-                                Case VoucherTypesEnum.transfer, VoucherTypesEnum.ContraCredit, VoucherTypesEnum.adjustments
+                                Case VoucherTypesEnum.TransferVoucher, VoucherTypesEnum.ContraCredit, VoucherTypesEnum.Adjustment
                                     If Not (.GLPL.AccountNature = 2) Then
                                         isValid = False
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0037") & "|"
@@ -208,7 +208,7 @@ Partial Public Class uDailyTransactions
                                 ' Cash vouchers outside clearing: nature 5 only warns for credit
                                 ' or debit natures and fails for any other nature. Natures other
                                 ' than 1 and 5 fail.
-                                Case VoucherTypesEnum.Cash
+                                Case VoucherTypesEnum.CashVoucher
                                     If VoucherTakenFrom <> ModuleTypesEnum.ClearingModule Then
                                         If .GLPL.AccountNature = 5 Then
                                             If CrDr = TransactionNatureEnum.TransferCredit Or CrDr = TransactionNatureEnum.Credit Then

@@ -39,7 +39,7 @@ Partial Public Class uDailyTransactions
 
             With Accounts
                 Select Case VoucherType
-                    Case VoucherTypesEnum.vchRecurringDepositInstalment 'RDI     
+                    Case VoucherTypesEnum.RDInstallment 'RDI     
                         If DepositNumber = 0 Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0073") & "|"
                             blnNoError = False
@@ -74,7 +74,7 @@ Partial Public Class uDailyTransactions
                                 End If
                             End If
                         End If
-                    Case VoucherTypesEnum.vchFixedDeposit, VoucherTypesEnum.vchFixedDepositPartWithdrawal
+                    Case VoucherTypesEnum.FixedDeposit, VoucherTypesEnum.vchFixedDepositPartWithdrawal
                         If DepositNumber = 0 Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0073") & "|"
                             blnNoError = False
@@ -153,7 +153,7 @@ Partial Public Class uDailyTransactions
                     ' A voucher type passes only if it is listed in this Select. Any other type,
                     ' even one checked in the Select above, falls to Case Else and fails with
                     ' Trn0047.
-                    Case VoucherTypesEnum.vchFixedDeposit, VoucherTypesEnum.vchRecurringDepositInstalment, VoucherTypesEnum.vchFixedDepositInstalment _
+                    Case VoucherTypesEnum.FixedDeposit, VoucherTypesEnum.RDInstallment, VoucherTypesEnum.vchFixedDepositInstalment _
                     , VoucherTypesEnum.vchDepositMaturity, VoucherTypesEnum.vchCumulativeDeposit, VoucherTypesEnum.vchFixedDepositPartWithdrawalC _
                     , VoucherTypesEnum.vchRecurringDepositPartWithdrawal, VoucherTypesEnum.vchCumulativeDepositWithdrawal _
                     , VoucherTypesEnum.vchCashDepositMachineDeposits
@@ -164,7 +164,7 @@ Partial Public Class uDailyTransactions
 
                     Case VoucherTypesEnum.vchInterestTDS
 
-                    Case VoucherTypesEnum.vchInterestPayment
+                    Case VoucherTypesEnum.InterestPayment
 
                         ' The interest split is checked only when InterestPayment is 1. The
                         ' maturity split is checked whenever it is given. An empty split string

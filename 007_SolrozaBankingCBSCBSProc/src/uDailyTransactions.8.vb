@@ -79,9 +79,9 @@ Partial Public Class uDailyTransactions
                     If IsValidChequeNumber = False Then IsValidMain = False
                 Case 1029 'Loose Cash Book Payment
                     If IsValidChequeNumber = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchPayOrderPayment
+                Case VoucherTypesEnum.PayOrderPayment
                     If IsValidPayOrderPayment() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchDraftPayment
+                Case VoucherTypesEnum.DraftPayment
                     If IsValidDraftPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchHODraftPayment
                     If IsValidHOPayment() = False Then IsValidMain = False
@@ -189,9 +189,9 @@ Partial Public Class uDailyTransactions
                         If IsValidChequeNumber() = False Then IsValidMain = False
                     End If
 
-                Case VoucherTypesEnum.gVchPayOrderPayment 'pay order
+                Case VoucherTypesEnum.PayOrderPayment 'pay order
                     If IsValidPayOrderPayment() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchDraftPayment 'draft
+                Case VoucherTypesEnum.DraftPayment 'draft
                     If IsValidDraftPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     If IBIT.IsValid = False Then IsValidMain = False : ErrorStr = ErrorStr & IBIT.ErrorStr
@@ -248,9 +248,9 @@ Partial Public Class uDailyTransactions
                     If ChequeNumber <> 0 Then
                         If IsValidChequeNumber = False Then IsValidMain = False
                     End If
-                Case VoucherTypesEnum.gVchPayOrderPayment 'pay order
+                Case VoucherTypesEnum.PayOrderPayment 'pay order
                     If IsValidPayOrderPayment() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchDraftPayment 'draft
+                Case VoucherTypesEnum.DraftPayment 'draft
                     If IsValidDraftPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     Dim IsValid As Boolean
@@ -430,11 +430,11 @@ Exit_IsValidChequeNumber:
 
             IsValidMain = True
             Select Case VoucherType
-                Case VoucherTypesEnum.gVchGovt
+                Case VoucherTypesEnum.Government
                     If IsValidForGovt() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchDraftPayment, VoucherTypesEnum.gVchPayOrderPayment, VoucherTypesEnum.gVchFDIPayment, VoucherTypesEnum.gVchHODraftPayment, VoucherTypesEnum.gVchDailyFDIPayment
+                Case VoucherTypesEnum.DraftPayment, VoucherTypesEnum.PayOrderPayment, VoucherTypesEnum.gVchFDIPayment, VoucherTypesEnum.gVchHODraftPayment, VoucherTypesEnum.gVchDailyFDIPayment
                     If IsValidInstrumentIssue() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchUtilityVoucher
+                Case VoucherTypesEnum.Utility
                     If IsValidForUtility() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     Dim IsValid As Boolean

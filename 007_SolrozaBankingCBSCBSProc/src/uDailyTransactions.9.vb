@@ -379,7 +379,7 @@ Partial Public Class uDailyTransactions
                     IsUtility = True
                 End If
             End If
-            If VoucherType = VoucherTypesEnum.DDVoucher Or VoucherType = VoucherTypesEnum.BCVoucher Or IsUtility Then
+            If VoucherType = VoucherTypesEnum.DemandDraft Or VoucherType = VoucherTypesEnum.BCVoucher Or IsUtility Then
                 If (IsUtility Or TrnProcessType = TransProcessEnum.RealTransaction Or TrnProcessType = TransProcessEnum.Simulator Or (TrnProcessType = TransProcessEnum.Vouchers And (VoucherTakenFrom = ModuleTypesEnum.SBCA Or VoucherTakenFrom = ModuleTypesEnum.CACASA))) And PostOffLine = False Then
                     If RemitDetails Is Nothing Then
                         RemitDetails = New bTrnRemitDetails
@@ -392,7 +392,7 @@ Partial Public Class uDailyTransactions
                         .BranchCode = BranchCode
                         .AutoID = Auto_Renamed
                         .TrnDate = TrnDate
-                        .SUBTRCODE = IIf(VoucherType = VoucherTypesEnum.DDVoucher Or RemitDetails.ModuleType = ModuleTypesEnum.Utility, "DD", "BC")
+                        .SUBTRCODE = IIf(VoucherType = VoucherTypesEnum.DemandDraft Or RemitDetails.ModuleType = ModuleTypesEnum.Utility, "DD", "BC")
                         blnRetCode = .InsertUpdateRecord(UpdateMode)
                         If blnRetCode = False Then
                             ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0160") & "|"

@@ -485,7 +485,7 @@ IntOfflineSkip:
             Else
                 .dlyCrDr = 3
             End If
-            .dlyVoucherType = VoucherTypesEnum.Transfer
+            .dlyVoucherType = VoucherTypesEnum.TransferVoucher
             .dlyVoucherTakenFrom = VoucherTakenFrom
             .dlyTransactionCode = .BranchCode
             .dlyChequeDate = .dlyTrnDate
@@ -598,7 +598,7 @@ IntOfflineSkip:
             End If
             .dlyTrnDate = CDate(objWorkingDate)
             .dlyTransactionCode = .BranchCode
-            .dlyVoucherType = VoucherTypesEnum.Transfer
+            .dlyVoucherType = VoucherTypesEnum.TransferVoucher
             .dlyVoucherTakenFrom = VoucherTakenFrom
             .dlyTrnType = 11
             .dlyParticulars = strParticulars
@@ -654,7 +654,7 @@ IntOfflineSkip:
                 Else
                     .dlyCrDr = 3
                 End If
-                .dlyVoucherType = VoucherTypesEnum.Transfer
+                .dlyVoucherType = VoucherTypesEnum.TransferVoucher
                 .dlyVoucherTakenFrom = VoucherTakenFrom
                 .dlyTransactionCode = .BranchCode
                 .dlyChequeDate = .dlyTrnDate
@@ -694,7 +694,7 @@ IntOfflineSkip:
                         .dlyTrnType = 11
                     End If
                     .dlyCrDr = CrDr
-                    .dlyVoucherType = VoucherTypesEnum.Transfer
+                    .dlyVoucherType = VoucherTypesEnum.TransferVoucher
                     .dlyVoucherTakenFrom = VoucherTakenFrom
                     .dlyTransactionCode = .BranchCode
                     .dlyChequeDate = .dlyTrnDate
@@ -765,7 +765,7 @@ IntOfflineSkip:
             .dlyCurrencyAmt = .CurrencyAmount
             .dlyCurrencyCode = .CurrencyCode
             .dlyCurrencyRate = .CurrencyRate
-            .dlyVoucherType = VoucherTypesEnum.Transfer
+            .dlyVoucherType = VoucherTypesEnum.TransferVoucher
             .dlyVoucherTakenFrom = VoucherTakenFrom
             .dlyValueDate = datValueDate
             If .dlyParticulars.Contains("ATM CASH Withdrawal") Then

@@ -63,7 +63,7 @@ Partial Public Class dDailytransactions
 			' standing instruction will check for balance against entire single ouststanding advance
 			strQuery = GetSelectQuery("dailytransactions") & _
 				" where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & _
-				" and status = 0 and authorised = 0 and type < 26 and vouchertype = " & VoucherTypesEnum.vLoanSubsidy
+				" and status = 0 and authorised = 0 and type < 26 and vouchertype = " & VoucherTypesEnum.LoanSubsidy
 			
 			GetRSForLoanSubsidyFromTransferBatch = OpenDataTable(strQuery, TableName)
 			
@@ -105,14 +105,14 @@ Partial Public Class dDailytransactions
 			strQuery = GetSelectQuery("dailytransactions") & _
                         " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & _
                         " and status = 0 and authorised = 0 and type < 26 and vouchertype in (" & VoucherTypesEnum.vTDDepositScheme & _
-                        "," & VoucherTypesEnum.vRDs & ")"
+                        "," & VoucherTypesEnum.RecurringDeposit & ")"
             ' The second part picks entries of other branches whose transactioncode is this branch
             ' and which are already authorised. It cannot overlap the first part, which requires
             ' authorised = 0, so union all returns no duplicates.
             strQuery = strQuery & " union all  " & GetSelectQuery("dailytransactions") & _
                 " where transactioncode = " & iBranchCode & " and transactioncode <> branchcode and scrollid = " & _
                 iBatchID & " and status = 0 and authorised = 1 and status =0  and type < 26 and vouchertype in (" & _
-                VoucherTypesEnum.vTDDepositScheme & "," & VoucherTypesEnum.vRDs & ")"
+                VoucherTypesEnum.vTDDepositScheme & "," & VoucherTypesEnum.RecurringDeposit & ")"
 			
 			GetRsForNewTD_RD = OpenDataTable(strQuery, TableName)
 			
@@ -357,7 +357,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("AcType") = pDebitAcType
             NewRow.Item("ChequeDate") = pTrnDate
             NewRow.Item("VoucherTakenFrom") = pVoucherTakenFrom
-            NewRow.Item("VoucherType") = CInt(VoucherTypesEnum.vCash)
+            NewRow.Item("VoucherType") = CInt(VoucherTypesEnum.CashVoucher)
             NewRow.Item("ScrollID") = scrollID
             NewRow.Item("TDBatchNumber") = TDBatchNumber
             NewRow.Item("ValueDate") = pTrnDate
@@ -426,7 +426,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("AcType") = pCreditAcType
 
             NewRow.Item("VoucherTakenFrom") = pVoucherTakenFrom
-            NewRow.Item("VoucherType") = CInt(VoucherTypesEnum.vCash)
+            NewRow.Item("VoucherType") = CInt(VoucherTypesEnum.CashVoucher)
             NewRow.Item("ScrollID") = scrollID
             NewRow.Item("TDBatchNumber") = TDBatchNumber
             NewRow.Item("ValueDate") = pTrnDate

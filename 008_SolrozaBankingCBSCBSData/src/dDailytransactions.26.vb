@@ -263,7 +263,7 @@ Partial Public Class dDailytransactions
                     Else
                         .dlyCrDr = VoucherTypeEnum.Debit
                     End If
-                    .dlyVoucherType = VoucherTypesEnum.Cash
+                    .dlyVoucherType = VoucherTypesEnum.CashVoucher
                     .dlyVoucherTakenFrom = lngVoucherFrom
                     .dlyTransactionCode = .BranchCode
                     .dlyChequeDate = .dlyTrnDate
@@ -343,7 +343,7 @@ Partial Public Class dDailytransactions
                     .dlyBranchCode = .BranchCode
                     .dlyTrnDate = lngWorkingDate
                     .dlyTransactionCode = .BranchCode
-                    .dlyVoucherType = VoucherTypesEnum.Cash
+                    .dlyVoucherType = VoucherTypesEnum.CashVoucher
                     .dlyVoucherTakenFrom = lngVoucherFrom
                     .dlyTrnType = lngTrnType
                     .dlyParticulars = strParticulars
@@ -403,7 +403,7 @@ Partial Public Class dDailytransactions
                     .dlyCurrencyAmt = .CurrencyAmount
                     .dlyCurrencyCode = .CurrencyCode
                     .dlyCurrencyRate = .CurrencyRate
-                    .dlyVoucherType = VoucherTypesEnum.Cash
+                    .dlyVoucherType = VoucherTypesEnum.CashVoucher
                     .dlyVoucherTakenFrom = lngVoucherFrom
 
                     If Proc_InsertDailyTrans_SP(pobjDB, CN, dbTrans) = False Then

@@ -327,7 +327,7 @@ skipHOAccounts:
                     pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
                 End If
                 'Bug 10942
-                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
                 pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -418,7 +418,7 @@ skipHOAccounts:
                 End If
                 pobjDB.dlyTrnDate = ldtDefaultTrnDate
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
-                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                 pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                 pobjDB.dlyParticulars = lstrParticulars
@@ -459,7 +459,7 @@ skipHOAccounts:
                     Else
                         pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
                     End If
-                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -485,7 +485,7 @@ skipHOAccounts:
                     pobjDB.dlyValueDate = pobjDB.TrnDate
                     pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                     pobjDB.dlyCrDr = lint16crdr
-                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -586,7 +586,7 @@ skipcontra1:
                         pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                     End If
-                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     'Bug 5514 09012004
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
@@ -712,7 +712,7 @@ skipcontra1:
                     End If
                     pobjDB.dlyTrnDate = ldtDefaultTrnDate
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
-                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                    pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                     pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                     pobjDB.dlyParticulars = lstrParticulars
@@ -753,7 +753,7 @@ skipcontra1:
                             pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                         End If
-                        pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                        pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                         pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                         pobjDB.dlyTransactionCode = pobjDB.BranchCode
                         pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -782,7 +782,7 @@ skipcontra1:
                             pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                         End If
-                        pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                        pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                         pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                         pobjDB.dlyTransactionCode = pobjDB.BranchCode
                         pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -850,7 +850,7 @@ skipcontra:
                 pobjDB.dlyCurrencyAmt = pobjDB.CurrencyAmount
                 pobjDB.dlyCurrencyCode = pobjDB.CurrencyCode
                 pobjDB.dlyCurrencyRate = pobjDB.CurrencyRate
-                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.Contra
+                pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                 pobjDB.dlyValueDate = ldtDefaultValueDate
                 ' For example, "ATM CASH Withdrawal 500" for account 12345 becomes "ATM CASH With.

@@ -316,10 +316,10 @@ Partial Public Class dDailytransactions
                 pVoucherType = VoucherTypesEnum.InterestReceived
             ElseIf intLoanInd = 2 Then
                 vIPCGtableName = "TL.DuePenal"
-                pVoucherType = VoucherTypesEnum.PenalReceived
+                pVoucherType = VoucherTypesEnum.PenaltyReceived
             ElseIf intLoanInd = 3 Then
                 vIPCGtableName = "TL.DueCharges"
-                pVoucherType = VoucherTypesEnum.ChargesReceived
+                pVoucherType = VoucherTypesEnum.ChargeReceived
             ElseIf intLoanInd = 4 Then
                 vIPCGtableName = "d.amount as DueSilentInterest"
                 pVoucherType = VoucherTypesEnum.LnAddlSilentInt
@@ -359,7 +359,7 @@ Partial Public Class dDailytransactions
             End If
             ' Lists authorised disbursement debits (CrDr above 3) whose voucher was taken from
             ' cash or transfer and that still have a TrnLoanDetails row with status null or zero.
-            vSQL = "SELECT D.Auto,D.Amount,T.Name,D.CrDr,D.Particulars,D.Amount  FROM " & strDailyTable & " D,TransactionType T,TrnLoanDetails TL " & " Where TL.DailyAuto = D.Auto And TL.BranchCode = D.BranchCode And TL.Acno = D.Acno " & " AND TL.TrnDate=D.TrnDate AND T.Code=D.Type AND D.CrDr>3 " & " AND D.BranchCode=" & lgBranchId & " AND D.Acno=" & dblOrgAcno & " AND D.TrnDate='" & GetDateStringForSQL(vrOrgTrnDate, False) & "' " & " AND D.VoucherType=" & VoucherTypesEnum.LoanDisbursment & " AND (D.VoucherTakenFrom=" & VoucherTypesEnum.Cash & " OR D.VoucherTakenFrom=" & VoucherTypesEnum.Transfer & ") " & " AND D.Authorised=1 AND " & GetIsNullForSQL() & "(D.Status,0)=0 AND " & GetIsNullForSQL() & "(TL.Status,0)=0 " & " ORDER BY D.Auto"
+            vSQL = "SELECT D.Auto,D.Amount,T.Name,D.CrDr,D.Particulars,D.Amount  FROM " & strDailyTable & " D,TransactionType T,TrnLoanDetails TL " & " Where TL.DailyAuto = D.Auto And TL.BranchCode = D.BranchCode And TL.Acno = D.Acno " & " AND TL.TrnDate=D.TrnDate AND T.Code=D.Type AND D.CrDr>3 " & " AND D.BranchCode=" & lgBranchId & " AND D.Acno=" & dblOrgAcno & " AND D.TrnDate='" & GetDateStringForSQL(vrOrgTrnDate, False) & "' " & " AND D.VoucherType=" & VoucherTypesEnum.LoanDisbursementVoucher & " AND (D.VoucherTakenFrom=" & VoucherTypesEnum.CashVoucher & " OR D.VoucherTakenFrom=" & VoucherTypesEnum.TransferVoucher & ") " & " AND D.Authorised=1 AND " & GetIsNullForSQL() & "(D.Status,0)=0 AND " & GetIsNullForSQL() & "(TL.Status,0)=0 " & " ORDER BY D.Auto"
 
             GetLoanDisbursementListForReversal = OpenDataTable(vSQL, TableName, True)
 

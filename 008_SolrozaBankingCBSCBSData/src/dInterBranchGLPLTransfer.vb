@@ -425,7 +425,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                     Else
                         .dlyCrDr = 3 'G/L Debit
                     End If
-                    .dlyVoucherType = VoucherTypesEnum.Transfer
+                    .dlyVoucherType = VoucherTypesEnum.TransferVoucher
                     ' Cheque number and deposit number are cleared for the HO voucher. The party
                     ' voucher sets them back from the saved copies.
                     .dlyVoucherTakenFrom = intVoucherTakenFrom : .dlyTransactionCode = .BranchCode : .dlyChequeDate = .dlyTrnDate : .dlyChequeNo = 0 : .dlyDepositNumber = 0
@@ -486,7 +486,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                         .dlyAcno = dblHostBrHOAcno : .dlyBranchCode = .BranchCode
                     End If
                     .dlyTrnDate = curDate : .dlyTransactionCode = .BranchCode
-                    .dlyVoucherType = VoucherTypesEnum.Transfer
+                    .dlyVoucherType = VoucherTypesEnum.TransferVoucher
                     .dlyVoucherTakenFrom = intVoucherTakenFrom
                     .dlyTrnType = intTrnType : .dlyParticulars = strTrnPartculars
                     ' CrDr, TrnType and the value and cheque dates are set back from the saved
