@@ -295,6 +295,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum AlertType
+        LoanOverdue
+        LoanMaturity
         PromoScheme
         InwardRequestByCMS
         CreditClg
@@ -347,8 +349,6 @@ Public Class EnumClass
         InternetTransferToRegisteredBenepaidToBanks
         InternetTransferToRegisteredBenepaidToOthers
         InternetTransferToRegisteredBenepaidToInsurance
-        LoanOverdue
-        LoanMaturity
         ACCOUNTOPENED
         ScheduleInstructionnotExecuted
         LetterofCreditexpirydate
@@ -718,7 +718,6 @@ Public Class EnumClass
         SB2LB
         SB2CB
         MICR
-        BNTye
         FenranixBank
         BridafenBank
         Urban
@@ -1079,7 +1078,6 @@ Public Class EnumClass
         Deposit
         Bank
         Employee
-        Split
         Assets
         SOCIETYAC
     End Enum
@@ -3448,10 +3446,6 @@ Public Class EnumClass
         Rejected
     End Enum
 
-    Public Enum ModuleTypeEnum
-        GetRecord
-        Minor
-    End Enum
 
     Public Enum ModuleTypesEnum
         POFC
@@ -4495,7 +4489,6 @@ Public Class EnumClass
         UTRNO_24
         MoneyExchangeNumber
         TransportMaster
-        ChangesLogNumber
         RunningNumbers_CashPayIn_ScrollNumber
         RunningNumbers_CashReceipt_ScrollNumber
         RunningNumbers_DebitClearing_ScrollNumber
@@ -6587,12 +6580,9 @@ Public Class EnumClass
         DepositLoans
         DepositsScheme
         FDAccounts
-        Guarantee
         ID_CC_ACCOUNT
         ID_LOAN_ACCOUNT
         Loan
-        Loans
-        Locker
         RecurringAccount
         SBAccounts
         Saving
@@ -6826,8 +6816,6 @@ Public Class EnumClass
     Public Enum TrnTypes
         AmortiseInterestWithChargeCutting
         OCCDiffInterest
-        Transfer
-        NewLoanLedgerfees
     End Enum
 
     Public Enum eValidationMode
@@ -6871,8 +6859,6 @@ Public Class EnumClass
 
     Public Enum TransType
         Contra
-        PurchaseOfDemandDraft
-        TransferWithdraw
     End Enum
 
     Public Enum enumUserTypes
@@ -7195,17 +7181,6 @@ Public Class EnumClass
         HO_Clearing_Banks
         HoExtract
         RptALMFdPeriodAmt
-        ID_LOAN_ACCOUNT
-        ID_CC_ACCOUNT
-        eLoans
-        eCurrentAndSavings
-        ePayorder
-        Saving
-        eGLPL
-        eDeposits
-        eLocker
-        ACCOUNT_TYPE_CASHCREDIT
-        ACCOUNT_TYPE_LOANS
     End Enum
 
     Public Enum DataTransferFromClass
@@ -7372,9 +7347,6 @@ Public Class EnumClass
         Credit
     End Enum
 
-    Public Enum RemittanceTransTypeEnum
-        rmBankDraft
-    End Enum
 End Class
 
 ''' <summary>

@@ -236,7 +236,7 @@ End Property
         Try
             PrevDate = FetchWorkingDate(mModuleID)
             bCmd = New bRunningNumbers
-            lngRNO = bCmd.NextNumber(RunningNumbersEnum.ChangesLogNumber)
+            lngRNO = bCmd.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             With rsMain
                 oldDescription = IIf(IsDBNull(.Rows(0).Item("Description")), "", .Rows(0).Item("Description"))
                 OldType = IIf(IsDBNull(.Rows(0).Item("Type")), 0, .Rows(0).Item("Type"))
