@@ -1983,24 +1983,13 @@ Public Class EnumClass
     Public Enum CRDR
         Member_Deposits
         Interest_Received
-        CREDIT
-        DEBIT
-    End Enum
-
-    Public Enum CrDrEnum
-        Credit
-        Debit
-        ClearingDebit
-        Cheque
     End Enum
 
     Public Enum CRDRIndicatorEnum
         PostDatedPayment
-        Deposit
     End Enum
 
     Public Enum CrDrTypeEnum
-        CreditTransaction
         Transaction
         Transaction_Trf_Corporation
     End Enum
@@ -2008,15 +1997,6 @@ Public Class EnumClass
     Public Enum CrDrTypesEnum
         VirCR
         Debit_Cr
-        Credit_Cr
-        Debit_Dr
-    End Enum
-
-    Public Enum CreditDebitEnum
-        Transfer
-        Debit
-        Credit
-        Contra
     End Enum
 
     Public Enum CreditStatusEnum
@@ -2229,11 +2209,6 @@ Public Class EnumClass
 
     Public Enum DrawnAccountTypeEnum
         IWDClg
-    End Enum
-
-    Public Enum DrCrEnum
-        drTransaction
-        crTransaction
     End Enum
 
     Public Enum DupInstrStatusEnum
@@ -4773,10 +4748,6 @@ Public Class EnumClass
         CollectionTypeTrn
     End Enum
 
-    Public Enum TransactionCrDrEnum
-        DEBIT
-    End Enum
-
     Public Enum TransactionEnum
         InterestReceivable
         ChargesPayable
@@ -4793,7 +4764,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionNatureEnum
-        Credit
+        Credit = 3
         Debit
         ReceivableCredited
         ReceivableDebited
@@ -5383,7 +5354,6 @@ Public Class EnumClass
         Cash_Deposit
         Intrabranch
         Delayed
-        Transfer
     End Enum
 
     Public Enum TrnFDOptionEnum

@@ -170,7 +170,7 @@ NoRec:
 
                     ' The result of this second save is not checked. The function reports True
                     ' once the first entry is saved.
-                    sSaveDailyTrn(pCharges, CrDr.Debit, mNarr, pPLAcNo, 15, AccNo, ErrFlag, ZTRNCT, RecPos, 0, "")
+                    sSaveDailyTrn(pCharges, TransactionNatureEnum.Debit, mNarr, pPLAcNo, 15, AccNo, ErrFlag, ZTRNCT, RecPos, 0, "")
 
                     ApplyChargesForTurnover = True
                 Else

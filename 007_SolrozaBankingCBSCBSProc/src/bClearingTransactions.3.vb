@@ -203,7 +203,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 mvarTDBatchNumber = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBatchNumber)
                 ' Every inserted entry is a debit. Instruments_Credit entries keep the status
                 ' the caller set, and all others start Active.
-                CrDr = CRDRENUM.DEBIT
+                CrDr = TransactionNatureEnum.Debit
                 If Not TrnType = ClearingTypesEnum.Instruments_Credit Then
                     Status = TransactionStatusEnum.Active
                 End If

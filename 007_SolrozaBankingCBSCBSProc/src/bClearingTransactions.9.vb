@@ -416,7 +416,7 @@ Partial Public Class bClearingTransactions
                 Acno = Val(Mid(VarRowData(i), 1, 13))
                 BranchCode = lgBranchId
                 TrnDate = dateWorkingDate
-                CrDr = (CrDrEnum.Credit)
+                CrDr = (TransactionNatureEnum.Credit)
                 ClgType = intClgTp
                 Particulars = "O/w Clg Through File"
                 TrnType = (ClgTransTypeEnum.Unposted)
@@ -489,7 +489,7 @@ Partial Public Class bClearingTransactions
                 BranchCode = lgBranchId
                 TrnDate = dateWorkingDate
                 ClgType = intClgTp
-                CrDr = (CrDrEnum.Credit)
+                CrDr = (TransactionNatureEnum.Credit)
                 TrnType = (ClgTransTypeEnum.Unposted)
                 Amount = CDec(varValdData(2))
                 ChequeDate = varValdData(1)

@@ -25,7 +25,7 @@ Partial Public Class bDailyTransactions
                 iScrollID = CInt(dtBalances.Rows(0)("ScrollID"))
             End If
             'Deleting Tax VchNo 
-            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.OtherPayment)
+            dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.OtherPayment)
 
             ' With no other-payment cash debit in the scroll, the result is False. The
             ' withholding-tax step below still runs, and this flag only reports that no voucher
@@ -58,7 +58,7 @@ Partial Public Class bDailyTransactions
             ' minus the previous TDS amount. For example, an amount of 1000 with a TDS of 100
             ' selects the withholding-tax row with Amount 900.
             If _BankNature = EnumClass.BankNatureEnum.eBUDDHIST Then
-                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, CrDrEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
+                dtBalances = dclsTrn.GetRecByScrollIdAndCrDr(ScrollID, BranchCode, TransactionNatureEnum.Debit, EnumClass.VoucherTypesEnum.CashVoucher, EnumClass.ModuleTypesEnum.eWITHHOLDING_TAX)
                 If Not dtBalances Is Nothing AndAlso dtBalances.Rows.Count <> 0 Then
                     Dim oRows() As DataRow
                     ' Only the first row with an exactly equal amount is taken; if there is no

@@ -1036,7 +1036,7 @@ Public Class bForwardBooking
                 ' whether or not the later save succeeds.
                 Me.ScrollID = ObjRunNo.NextNumber(RunningNumbersEnum.ForwardBookingID)
                 ' Every new booking is stored as a credit, whatever CrDr the caller set.
-                Me.CrDr = CrDrTypeEnum.CreditTransaction
+                Me.CrDr = TransactionNatureEnum.Credit
                 Me.Status = StatusTypeEnum.EffectedTransaction
                 Me.TrnDate = WorkingDate
                 Me.EntryTime = Now

@@ -69,9 +69,9 @@ Partial Public Class bFriTrans
                             ' leg always takes the opposite side, so each pair nets to zero for
                             ' the row's amount.
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             Else
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             End If
                             ' DailyTransaction takes no arguments and reads the class fields.
                             ' Acno, BranchCode, CreditDebit, Amount and Particulars must all hold
@@ -87,9 +87,9 @@ Partial Public Class bFriTrans
 
                         If objDaily.Accounts.GetRecord(Acno,, 0, 0, True, True) Then
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             Else
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             End If
                             DailyTransaction()
                         End If
@@ -105,9 +105,9 @@ Partial Public Class bFriTrans
                             LedgerNumber = objDaily.Accounts.Ledger
 
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             Else
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             End If
                             ' Acno stays HoGlMap for the next voucher and only the branch and side
                             ' change, so the same GL account is posted in both the row's branch
@@ -118,9 +118,9 @@ Partial Public Class bFriTrans
                             BranchCode = dr("hostbranch")
 
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             Else
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             End If
                             DailyTransaction()
 
@@ -134,9 +134,9 @@ Partial Public Class bFriTrans
 
                             If objDaily.Accounts.GetRecord(Acno,, 0, 0, True, True) Then
                                 If dr("CrDr") < 4 Then
-                                    CreditDebit = CrDrEnum.Debit
+                                    CreditDebit = TransactionNatureEnum.Debit
                                 Else
-                                    CreditDebit = CrDrEnum.Credit
+                                    CreditDebit = TransactionNatureEnum.Credit
                                 End If
                                 DailyTransaction()
                             End If
@@ -149,9 +149,9 @@ Partial Public Class bFriTrans
 
                             If objDaily.Accounts.GetRecord(Acno,, 0, 0, True, True) Then
                                 If dr("CrDr") < 4 Then
-                                    CreditDebit = CrDrEnum.Credit
+                                    CreditDebit = TransactionNatureEnum.Credit
                                 Else
-                                    CreditDebit = CrDrEnum.Debit
+                                    CreditDebit = TransactionNatureEnum.Debit
                                 End If
                                 DailyTransaction()
                             End If
@@ -166,9 +166,9 @@ Partial Public Class bFriTrans
                             BranchCode = dr("BranchCode")
                             Acno = dr("actypeglacno")
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             Else
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             End If
                             DailyTransaction()
 
@@ -176,9 +176,9 @@ Partial Public Class bFriTrans
                             Acno = dr("actypeglacno")
 
                             If dr("CrDr") < 4 Then
-                                CreditDebit = CrDrEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                             Else
-                                CreditDebit = CrDrEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                             End If
                             DailyTransaction()
                         End If
@@ -344,14 +344,14 @@ Cont:
                         ScrollId = 0
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.RBIRecvGLAcNo
-                        CreditDebit = CrDrEnum.Debit
+                        CreditDebit = TransactionNatureEnum.Debit
                         Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
                         'Bond Gl A/c No.
                         Acno = TmpBondRec.HoGLAcNo
-                        CreditDebit = CrDrEnum.Credit
+                        CreditDebit = TransactionNatureEnum.Credit
                         Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
@@ -394,14 +394,14 @@ Cont:
                         ScrollId = 0
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.HoGLAcNo
-                        CreditDebit = CrDrEnum.Debit
+                        CreditDebit = TransactionNatureEnum.Debit
                         Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Issue Amount"
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
                         'Acno = RBIRecv Gl A/c No.
                         Acno = TmpBondRec.RBIRecvGLAcNo
-                        CreditDebit = CrDrEnum.Credit
+                        CreditDebit = TransactionNatureEnum.Credit
                         Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Issue Amount"
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
@@ -443,7 +443,7 @@ Cont:
                         ScrollId = 0
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.RBIRecvGLAcNo
-                        CreditDebit = CrDrEnum.Debit
+                        CreditDebit = TransactionNatureEnum.Debit
                         Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Int. Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
@@ -451,7 +451,7 @@ Cont:
 
                         'Acno = bank HO currency cr total
                         Acno = TmpBondRec.HoGLAcNo
-                        CreditDebit = CrDrEnum.Credit
+                        CreditDebit = TransactionNatureEnum.Credit
                         Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Int. Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
@@ -504,14 +504,14 @@ Cont:
                         ScrollId = 0
                         BranchCode = dr("BranchCode")
                         Acno = FromAcno
-                        CreditDebit = CrDrEnum.Debit
+                        CreditDebit = TransactionNatureEnum.Debit
                         Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Rent Rece."
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
                         'To Acno
                         Acno = ToAcno
-                        CreditDebit = CrDrEnum.Credit
+                        CreditDebit = TransactionNatureEnum.Credit
                         Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Rent Rec."
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
@@ -558,7 +558,7 @@ Cont:
                         ScrollId = 0
                         BranchCode = dr("BranchCode")
                         Acno = CLng(dr("fromacno"))
-                        CreditDebit = CrDrEnum.Debit
+                        CreditDebit = TransactionNatureEnum.Debit
                         Particulars = "Dr. Account " & dr("fromacno") & " Fund Sweep In day End"
                         Amount = CDec(dr("Amount"))
                         .AcNo = Acno
@@ -597,7 +597,7 @@ Cont:
                         objbanking = New bDailyTransactions()
                         'trnsfer to account
                         Acno = CLng(dr("toacno"))
-                        CreditDebit = CrDrEnum.Credit
+                        CreditDebit = TransactionNatureEnum.Credit
                         Particulars = "Dr. Account " & dr("fromacno") & " Fund Sweep In day End"
                         Amount = CDec(dr("Amount"))
                         .AcNo = Acno

@@ -299,7 +299,7 @@ NextRow:
                     vnBrAccum = vnBrAccum + vnDTAmount
 
                     ' Call Function to Save in Daily Transaction
-                    vnDTCrDr = EnumClass.DrCrEnum.drTransaction
+                    vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                     vsDTParticular = "Accumulated Int. Apply"
 
                     vnDTAcNo = avRs(intCnt).Item("AcNo")
@@ -307,7 +307,7 @@ NextRow:
                     vnDTBrCode = avRs(intCnt).Item("BranchCode")
                     vnDTVchType = EnumClass.VoucherTypeEnum.JournalVch
                     sSaveDailyTrn()
-                    vnDTCrDr = EnumClass.DrCrEnum.crTransaction
+                    vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                     vsDTParticular = "Accumulated Int. for A/c " & avRs(intCnt).Item("AcNo")
                     vnDTAcNo = pvGlCode
                     vnDTTrnType = EnumClass.TransactionTypeEnum.acTypeDr

@@ -32,7 +32,7 @@ Partial Public Class bIntApply
                     mRoundOff = IIf(IsDBNull(dr.Item("CreditInterestRoundOff")), 0, dr.Item("CreditInterestRoundOff"))
                     vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
                     vnBrNormalCr += vnDTAmount
-                    vnDTCrDr = EnumClass.CrDrEnum.Credit
+                    vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                     vsDTParticular = "Accumulated Cr. Int. "
                     vnDTAcNo = rsAc.Item(i).Item("AcNo")
                     vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
@@ -133,7 +133,7 @@ Partial Public Class bIntApply
                         If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then
                             drAcMst("DrAppliedAmt") = vnDTAmount
                         End If
-                        vnDTCrDr = EnumClass.CrDrEnum.Debit
+                        vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                         vsDTParticular = "Normal Dr. Interest Apply Voucher"
                         vnDTAcNo = drAcMst("AcNo")
                         vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
@@ -146,7 +146,7 @@ Partial Public Class bIntApply
                         End If
 
 
-                        vnDTCrDr = EnumClass.CrDrEnum.Credit
+                        vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                         vnDTAcNo = drAcType("InterestReceivedAccount")
                         vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
@@ -186,7 +186,7 @@ skippingmsg:
                             vsDTParticular = "Ind7 Interest"
                             If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "OD Interest"
                         End If
-                        vnDTCrDr = EnumClass.CrDrEnum.Debit
+                        vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                         vnDTAcNo = drAcMst("AcNo")
                         vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                         vnDTBrCode = drAcMst("BranchCode")
@@ -220,7 +220,7 @@ skippingmsg:
                                 vsDTParticular = "Ind7 Interest"
                                 If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "OD Interest"
                             End If
-                            vnDTCrDr = EnumClass.CrDrEnum.Debit
+                            vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                             vnDTAcNo = drAcMst("AcNo")
                             vnDTTrnType = EnumClass.AccountTrnTypeEnum.Interest
                             vnDTBrCode = drAcMst("BranchCode")
@@ -256,7 +256,7 @@ skippingmsg:
                                     drAcMst("PnlAppliedAmt") = vnDTAmount
                                 End If
                                 vsDTParticular = "Penal Interest Voucher"
-                                vnDTCrDr = EnumClass.CrDrEnum.Debit
+                                vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                                 vnDTAcNo = drAcMst("AcNo")
                                 vnDTVchType = EnumClass.VoucherTypeEnum.PayChq
 
@@ -265,7 +265,7 @@ skippingmsg:
                                     sSaveDailyTrn()
                                 End If
 
-                                vnDTCrDr = EnumClass.CrDrEnum.Credit
+                                vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                                 vnDTAcNo = drAcType("PenalInterestAccount")
                                 vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
 
@@ -286,7 +286,7 @@ skippingmsgagain:           vnDTAmount = IIf(IsDBNull(drAcMst("PenalInterest")),
                             mRoundOff = IIf(IsDBNull(dr.Item("DebitInterestRoundOff")), 0, dr.Item("DebitInterestRoundOff"))
                             vnDTAmount = RoundOff(vnDTAmount, mRoundOff)
                             vnBrInd7Penal += vnDTAmount
-                            vnDTCrDr = EnumClass.CrDrEnum.Debit
+                            vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                             vsDTParticular = "Penal Ind7 Interest"
                             If mBankNature = EnumClass.BankNatureEnum.CoOperativeBank Then vsDTParticular = "Extra Interest"
                             vnDTAcNo = drAcMst("AcNo")

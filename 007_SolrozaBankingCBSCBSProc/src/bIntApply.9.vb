@@ -129,21 +129,21 @@ Partial Public Class bIntApply
                                         If vnSubItem = 1 And vnItem = 0 Then
                                             If vChkDr = True Then
                                                 vsDTParticular = " Cr. to multiple Ac  "
-                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
+                                                vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                                                 vnDTAcNo = drAcMst("AcNo")
                                             Else
-                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
+                                                vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                                                 vnDTAcNo = drAcMst("AcNo")
                                                 vsDTParticular = " Dr. to multiple Ac  "
                                             End If
                                             vnDTAmount = vnTotIntPct
                                         Else
                                             If vChkDr = True Then
-                                                vnDTCrDr = EnumClass.CrDrEnum.Debit
+                                                vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                                                 vnDTAcNo = arIntPaidAc(vnItem)
                                                 vsDTParticular = " Dr. -  multiple Ac  "
                                             Else
-                                                vnDTCrDr = EnumClass.CrDrEnum.Credit
+                                                vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                                                 vnDTAcNo = arIntPaidAc(vnItem)
                                                 vsDTParticular = " Cr. -  multiple Ac  "
                                             End If

@@ -546,8 +546,8 @@ Public Class bInterBranchGLPLTransfer
                     .EntryNode = CShort(drRow!EntryNode)
 
                     .dlyTrnAmount = CDec(drRow!Amount)
-                    .dlyTrnType = Enums.EnumClass.TransTypesEnum.Transfer
-                    .dlyCrDr = CrDrEnum.Debit
+                    .dlyTrnType = Enums.EnumClass.TransTypeEnum.Transfer
+                    .dlyCrDr = TransactionNatureEnum.Debit
                     ' A NULL DebitParti gives an empty string here, because DBNull.ToString
                     ' returns "".
                     .dlyParticulars = drRow!DebitParti.ToString.Trim
@@ -586,8 +586,8 @@ Public Class bInterBranchGLPLTransfer
                     .EntryNode = CShort(drRow!EntryNode)
 
                     .dlyTrnAmount = CDec(drRow!Amount)
-                    .dlyTrnType = Enums.EnumClass.TransTypesEnum.Transfer
-                    .dlyCrDr = CrDrEnum.Credit
+                    .dlyTrnType = Enums.EnumClass.TransTypeEnum.Transfer
+                    .dlyCrDr = TransactionNatureEnum.Credit
                     ' As on the debit side, a NULL CreditParti gives an empty string.
                     .dlyParticulars = drRow!CreditParti.ToString.Trim
                     .dlyChequeNo = 0

@@ -98,7 +98,7 @@ Partial Public Class bNewDate
                 If .Amount = 0 Then Exit Function
                 ' Plain credit and debit codes below Transfer go through the stored procedure
                 ' unless the caller disables it. Transfer codes are written record by record.
-                If CreditDebit < CreditDebitEnum.Transfer And pThroughSP = True Then
+                If CreditDebit < TransactionNatureEnum.Transfer And pThroughSP = True Then
                     DailyTransaction = InsertThruSP(objDaily)
                 Else
                     DailyTransaction = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -239,7 +239,7 @@ Partial Public Class bNewDate
                             If .NetPayable - rsMain.Rows(I).Item("ChequeAmount") > 0 Then
                                 TransferBatchNumber = 0
                                 TrnType = 21
-                                CreditDebit = CreditDebitEnum.Debit
+                                CreditDebit = TransactionNatureEnum.Debit
                                 AcNo = InterestPaidAcno
                                 DepositNumber = .DepositNumber
                                 BranchCode = .BranchCode
@@ -256,7 +256,7 @@ Partial Public Class bNewDate
                                 If InterestPayableAcno = 0# Or InterestPayableAcno = InterestAcno Then
                                     TrnType = 21
                                 End If
-                                CreditDebit = CreditDebitEnum.Credit
+                                CreditDebit = TransactionNatureEnum.Credit
                                 AcNo = .Acno
                                 DepositNumber = .DepositNumber
                                 BranchCode = .BranchCode
@@ -512,7 +512,7 @@ ErrLine:
                                        .AcNo, NodeID, objDaily.EntryTime, UserId, sErrorLine)
                                     End If
                                 End If
-                                Call AddRecToIncomeLekage(158, BranchCode, WorkingDate, objDaily.TrnAuto, ChgAcNo, OdR.Item("chgplac"), CreditDebitEnum.Credit, Particulars, 158, 0, 0, Amount, Amount, 0, 0)
+                                Call AddRecToIncomeLekage(158, BranchCode, WorkingDate, objDaily.TrnAuto, ChgAcNo, OdR.Item("chgplac"), TransactionNatureEnum.Credit, Particulars, 158, 0, 0, Amount, Amount, 0, 0)
                                 ChgAcNo = 0
                             End If
                         End If

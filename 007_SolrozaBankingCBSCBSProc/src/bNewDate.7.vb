@@ -191,7 +191,7 @@ Partial Public Class bNewDate
                     DailyTransaction(True)
 
                     AcNo = MaturityAcno
-                    Me.CreditDebit = EnumClass.CRDRIndicatorEnum.Deposit
+                    Me.CreditDebit = EnumClass.TransactionNatureEnum.Deposit
                     Me.Amount = MaturityAmount
                     Me.Particulars = "Capital Notes FD Maturity Amount From A/c#" & vAcno
                     Me.VoucherType = EnumClass.VoucherTypeEnum.CreditVoucher 'Transfer Voucher

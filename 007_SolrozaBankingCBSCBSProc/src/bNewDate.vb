@@ -143,7 +143,7 @@ Partial Public Class bNewDate
                             AcNo = .Acno
                             DepositNumber = .DepositNumber
                             BranchCode = .BranchCode
-                            CreditDebit = EnumClass.CrDrEnum.Debit
+                            CreditDebit = EnumClass.TransactionNatureEnum.Debit
                             Amount = deciInterestAmount
                             Particulars = "Amt trfr to " & AcType
                             LedgerNumber = Ledger
@@ -168,7 +168,7 @@ Partial Public Class bNewDate
                             If AccountOpen And AcType <> 0 Then
                                 AcNo = AcType
                                 DepositNumber = 0
-                                CreditDebit = EnumClass.CrDrEnum.Credit
+                                CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                 TrnType = EnumClass.TransactionType.Transfer
                                 Amount = deciNetAmount
                                 Particulars = "Amt trfr from " & dblAcNo & "/" & intMaturityDepNo
@@ -197,7 +197,7 @@ Partial Public Class bNewDate
                                     If objDaily.Accounts.GetRecord(rsCr.Rows(intCrCntr)("PayToAcno"), Nothing, 0, 0, True, True) = True Then
                                         AcNo = rsCr.Rows(intCrCntr)("PayToAcno")
                                         DepositNumber = 0
-                                        CreditDebit = EnumClass.CrDrEnum.Credit
+                                        CreditDebit = EnumClass.TransactionNatureEnum.Credit
                                         TrnType = EnumClass.TransactionType.Transfer
                                         ' Int(x + 0.5) rounds each share half up to a whole unit.
                                         ' For example, a net of 10000 split 33.33/33.33/33.34
@@ -292,7 +292,7 @@ Partial Public Class bNewDate
                             Amount = CType(.DepositAmount - .PartWithdrawal, Decimal)
                             DepositNumber = .DepositNumber
                             BranchCode = .BranchCode
-                            CreditDebit = EnumClass.CrDrEnum.Debit
+                            CreditDebit = EnumClass.TransactionNatureEnum.Debit
                             TrnType = EnumClass.TransactionType.Transfer
                             VoucherType = EnumClass.TransferScroll.FDPayment
                             Particulars = "FD Auto Renewal"
@@ -460,7 +460,7 @@ Partial Public Class bNewDate
                             DepositNumber = .DepositNumber
                             AcNo = .Acno
                             BranchCode = .BranchCode
-                            CreditDebit = EnumClass.CrDrEnum.Credit
+                            CreditDebit = EnumClass.TransactionNatureEnum.Credit
                             TrnType = EnumClass.TransactionType.Transfer
                             Particulars = "Renewal OF " & rsMain.Rows(intcntr)("DepositNumber") & " for " & .DepositNumber
                             LedgerNumber = objDaily.Accounts.Ledger

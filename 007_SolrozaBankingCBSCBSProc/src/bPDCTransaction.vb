@@ -678,7 +678,7 @@ Public Class bPDCTransaction
                 With objTrn
                     .BranchCode = lgBranchId
                     .Acno = AcNo
-                    .CrDr = CrDrEnum.Credit
+                    .CrDr = TransactionNatureEnum.Credit
                     .TrnType = TrnType
                     ' The credit is for this one cheque's amount, not the header's total amount.
                     .Amount = objPDCDet.Amount

@@ -453,7 +453,7 @@ Public Class bTrnClearingAscii
                 .VoucherType = VoucherTypesEnum.BuyDrafts
                 .VoucherTakenFrom = ModuleTypesEnum.Clearing_Input
                 .TrnType = TransactionTypesEnum.TransferDebit
-                .CrDr = TransactionCrDrEnum.DEBIT
+                .CrDr = TransactionNatureEnum.Debit
                 .OperatorStr = Me.OperatorStr
                 .EntryNode = Me.EntryNode
                 .drawername = Me.drawername
@@ -516,7 +516,7 @@ Public Class bTrnClearingAscii
                             .ChequeNumber = dr("ChequeNumber").Value
                             .Amount = dr("Amount").Value
                             .TrnType = TransactionTypesEnum.TransferDebit
-                            .CrDr = TransactionCrDrEnum.DEBIT
+                            .CrDr = TransactionNatureEnum.Debit
                             .VoucherType = VoucherTypesEnum.BuyDrafts
                             .VoucherTakenFrom = ModuleTypesEnum.Clearing_Input
                             .OperatorID = dr("Operator").Value

@@ -499,7 +499,7 @@ Public Class bTrnTellerReversals
                     ' The reversal posts as a credit at rate 1, so CurrencyAmount always equals
                     ' Amount. It is marked authorised and reversed and is not sent for
                     ' authorisation.
-                    .CrDr = CrDrEnum.Credit
+                    .CrDr = TransactionNatureEnum.Credit
 
                     .C10000 = C10000
                     .C5000 = C5000

@@ -48,7 +48,7 @@ Partial Public Class uCleringTransactions
                 AcNo = Val(Mid(CStr(objArray(lgIndex)), 1, 13))
                 BranchCode = lgBranchId
                 TrnDate = dtWorkingDate
-                CrDr = CrDrEnum.Credit
+                CrDr = TransactionNatureEnum.Credit
                 ClgType = intClgTp
                 Particulars = "O/w Clg Through File"
                 TrnType = TransactionType.OutwardClearing
@@ -127,7 +127,7 @@ Partial Public Class uCleringTransactions
                 BranchCode = lgBranchId
                 TrnDate = dtWorkingDate
                 ClgType = intClgTp
-                CrDr = CrDrEnum.Credit
+                CrDr = TransactionNatureEnum.Credit
                 TrnType = TransactionType.OutwardClearing
                 Amount = objArray1(2)
                 ChequeDate = objArray1(1)

@@ -419,12 +419,12 @@ Partial Public Class uDailyTransactions
                     End If
 
                     'debit level message
-                    If CrDr < CrDrEnum.Credit AndAlso vItemType = 2 Then
+                    If CrDr < TransactionNatureEnum.Credit AndAlso vItemType = 2 Then
                         strTempr = strTempr & IIf(IsDBNull(RS.Item("Remarks")), "", RS.Item("Remarks")) & "|"
                     End If
 
                     'Credit level message
-                    If CrDr > CrDrEnum.Debit AndAlso vItemType = 3 Then
+                    If CrDr > TransactionNatureEnum.Debit AndAlso vItemType = 3 Then
                         strTempr = strTempr & IIf(IsDBNull(RS.Item("Remarks")), "", RS.Item("Remarks")) & "|"
                     End If
 

@@ -32,7 +32,7 @@ Partial Public Class uDailyTransactions
                 .BranchCode = objLoanAdv.BranchCode
                 .TrnDate = dtWorkingdate
                 .Amount = objLoanAdv.Charges
-                .CrDr = EnumClass.CrDrEnum.Credit
+                .CrDr = EnumClass.TransactionNatureEnum.Credit
                 .TrnType = EnumClass.TrxType.Cash
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
@@ -49,7 +49,7 @@ Partial Public Class uDailyTransactions
                     ' the income-leak record is written against.
                     .TrnAuto = 0
                     .AcNo = lngPlAcNo
-                    .CrDr = EnumClass.CrDrEnum.Debit
+                    .CrDr = EnumClass.TransactionNatureEnum.Debit
                     .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                     .Particulars = "Advance Loan Recovery Charges For A/c:" & objLoanAdv.AcNo
                     ' Only the credit leg on the loan account carries the service-tax info.
@@ -102,7 +102,7 @@ Partial Public Class uDailyTransactions
                     .BranchCode = objLoanPreCloser.BranchCode
                     .TrnDate = dtWorkingdate
                     .Amount = objLoanPreCloser.Charges
-                    .CrDr = EnumClass.CrDrEnum.Credit
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
@@ -121,7 +121,7 @@ Partial Public Class uDailyTransactions
                     If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         .TrnAuto = 0
                         .AcNo = lngPlAcNo
-                        .CrDr = EnumClass.CrDrEnum.Debit
+                        .CrDr = EnumClass.TransactionNatureEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "Loan Precloser Legal Charges For A/c:" & objLoanPreCloser.AcNo
                         .ServiceTaxVoucherInfo = ""
@@ -142,7 +142,7 @@ Partial Public Class uDailyTransactions
                     .BranchCode = objLoanPreCloser.BranchCode
                     .TrnDate = dtWorkingdate
                     .Amount = objLoanPreCloser.PrecloserCharges
-                    .CrDr = EnumClass.CrDrEnum.Credit
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
@@ -159,7 +159,7 @@ Partial Public Class uDailyTransactions
                     If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                         .TrnAuto = 0
                         .AcNo = lngGlNo
-                        .CrDr = EnumClass.CrDrEnum.Debit
+                        .CrDr = EnumClass.TransactionNatureEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "Loan PreCloser Charges For A/c:" & objLoanPreCloser.AcNo
                         .ServiceTaxVoucherInfo = ""
@@ -246,7 +246,7 @@ Partial Public Class uDailyTransactions
                 mvarParticulars = pParticulars & GetBusinessMessage(BusinessResource.TransResource, "Trn0466")
                 mvarVoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                 mvarVoucherTakenFrom = pOrgVchTakenFrom
-                mvarCrDr = EnumClass.CrDrEnum.Credit
+                mvarCrDr = EnumClass.TransactionNatureEnum.Credit
                 mvarScrollID = plgScrollID
                 mvarTDBatchNumber = pTDBatchNo
                 mvarSystemGenerated = 1
@@ -276,7 +276,7 @@ Partial Public Class uDailyTransactions
                     mvarAcNo = pPayableAcno
                     mvarTrnType = EnumClass.TrxType.GL_AC_NO_CASH_TRN
                     mvarVoucherType = EnumClass.VoucherTypesEnum.IncomeLeak
-                    mvarCrDr = EnumClass.CrDrEnum.Debit
+                    mvarCrDr = EnumClass.TransactionNatureEnum.Debit
                     ' The particulars accumulate. For pAcno 1001 the debit text is the credit
                     ' leg's text followed by " 1001".
                     mvarParticulars = mvarParticulars & " " & CStr(pAcno)
@@ -379,7 +379,7 @@ Partial Public Class uDailyTransactions
                     .BranchCode = mvarBranchCode
                     .TrnDate = mvarTrnDate
                     .Amount = objCBills.MarginAmount
-                    .CrDr = EnumClass.CrDrEnum.Credit
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSBills
@@ -401,7 +401,7 @@ Partial Public Class uDailyTransactions
 
                         .TrnAuto = 0
                         .AcNo = lngCPCSNO
-                        .CrDr = EnumClass.CrDrEnum.Debit
+                        .CrDr = EnumClass.TransactionNatureEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "CPCS Margin Transfer From A/c No : " & CStr(lngCurrentAcNo)
                         .ServiceTaxVoucherInfo = ""
@@ -464,7 +464,7 @@ Partial Public Class uDailyTransactions
                     .BranchCode = mvarBranchCode
                     .TrnDate = mvarTrnDate
                     .Amount = dblInterest
-                    .CrDr = EnumClass.CrDrEnum.Credit
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .TrnType = EnumClass.TrxType.Cash
                     .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSBills
@@ -488,7 +488,7 @@ Partial Public Class uDailyTransactions
 
                         .TrnAuto = 0
                         .AcNo = ObjActype.AccountType.InterestReceivedAccount
-                        .CrDr = EnumClass.CrDrEnum.Debit
+                        .CrDr = EnumClass.TransactionNatureEnum.Debit
                         .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                         .Particulars = "Cr. Int. for " & CStr(intIntDays) & " Days @" & dblIntRate.ToString("0.00") & "% for CPCS purchase amount " & objCBills.PurchaseAmount.ToString("0.00") & " from a/c no " & CStr(lngCurrentAcNo)
                         .ServiceTaxVoucherInfo = ""

@@ -43,7 +43,7 @@ Partial Public Class dDailytransactions
             strSQL = "SELECT Count(*)," & GetIsNullForSQL() & "(SUM(Amount),0) FROM " & strInwardTable & " D,TrnClgDetails T " _
                 & "WHERE  D.BranchCode=" & lgBranchId & " AND " & GetIsNullForSQL() & "(D.Status,0)=0 AND D.Authorised=0 AND " _
                 & " T.Auto=D.Auto And T.BranchCode=D.BranchCode AND T.TrnDate=D.TrnDate AND " _
-                & " D.CrDr=" & CrDrEnum.ClearingDebit _
+                & " D.CrDr=" & TransactionNatureEnum.ClearingDebit _
                 & " AND T.Type=" & intClgTp & " AND D.TrnDate='" & GetDateStringForSQL(vrTrnDate, False) & "'"
             Rs = OpenDataTable(strSQL, TableName, True)
             If Rs.Rows.Count Then
@@ -55,7 +55,7 @@ Partial Public Class dDailytransactions
             strSQL = "SELECT Count(*)," & GetIsNullForSQL() & "(SUM(Amount),0) FROM " & strInwardTable & " D,TrnClgDetails T " _
                 & "WHERE  D.BranchCode=" & lgBranchId & " AND " & GetIsNullForSQL() & "(D.Status,0)=0 AND D.Authorised=1 AND " _
                 & " T.Auto=D.Auto And T.BranchCode=D.BranchCode AND T.TrnDate=D.TrnDate AND " _
-                & " D.CrDr=" & CrDrEnum.ClearingDebit _
+                & " D.CrDr=" & TransactionNatureEnum.ClearingDebit _
                 & " AND T.Type=" & intClgTp & " AND D.TrnDate='" & GetDateStringForSQL(vrTrnDate, False) & "'"
             Rs = OpenDataTable(strSQL, TableName, True)
             If Rs.Rows.Count Then
@@ -70,7 +70,7 @@ Partial Public Class dDailytransactions
                 & " D.Authorised=1 AND T.Auto=D.Auto And T.BranchCode=D.BranchCode AND T.TrnDate=D.TrnDate AND " _
                 & " IR.DailyAuto = T.Auto And IR.BranchCode = T.BranchCode And IR.TrnDate = T.TrnDate " _
                 & " AND IR.DailyAuto=D.Auto AND IR.BranchCode=D.BranchCode AND IR.TrnDate=D.TrnDate " _
-                & " AND D.CrDr=" & CrDrEnum.ClearingDebit _
+                & " AND D.CrDr=" & TransactionNatureEnum.ClearingDebit _
                 & " AND T.Type=" & intClgTp & " AND  D.TrnDate='" & GetDateStringForSQL(vrTrnDate, False) & "'"
             Rs = OpenDataTable(strSQL, TableName, True)
             If Rs.Rows.Count Then
@@ -263,7 +263,7 @@ Partial Public Class dDailytransactions
                 strSql = " select * from ( Select trndate from monthlytransactions " & _
                 "  where acno = " & pAcno & " and DepositNumber = " & pDepositNo & _
                 " and Trndate > '" & pInstAfterDate.ToString(SQLDATEFORMAT(False), usCulture) & "'  " & _
-                " and CrDr between " & CrDrEnum.Credit & " and " & CrDrEnum.Cheque & " and (VoucherType = " & _
+                " and CrDr between " & TransactionNatureEnum.Credit & " and " & TransactionNatureEnum.Cheque & " and (VoucherType = " & _
                 VoucherTypesEnum.Installment & " or VoucherType = " & _
                 VoucherTypesEnum.DepositPayment & ")" & " order by trndate asc ) " & _
                 "where rownum < 2"
@@ -271,7 +271,7 @@ Partial Public Class dDailytransactions
                 strSql = " Select top 1 trndate from monthlytransactions " & _
                 "  where acno = " & pAcno & " and DepositNumber = " & pDepositNo & _
                 " and Trndate > '" & pInstAfterDate.ToString(SQLDATEFORMAT(False), usCulture) & "'  " & _
-                " and CrDr between " & CrDrEnum.Credit & " and " & CrDrEnum.Cheque & " and (VoucherType = " & _
+                " and CrDr between " & TransactionNatureEnum.Credit & " and " & TransactionNatureEnum.Cheque & " and (VoucherType = " & _
                 VoucherTypesEnum.Installment & " or VoucherType = " & _
                 VoucherTypesEnum.DepositPayment & ")" & " order by trndate asc "
             End If

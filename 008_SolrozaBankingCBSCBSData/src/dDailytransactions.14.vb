@@ -337,7 +337,7 @@ Partial Public Class dDailytransactions
             ' For a CREDIT or DEBIT side the row's type is also set to 3; any other crdr value
             ' leaves type unchanged. The row is keyed by branch, trndate and auto, with the date
             ' formatted through usCulture so the literal does not follow the thread culture.
-            If pNewCrDr = CRDR.CREDIT Or pNewCrDr = CRDR.DEBIT Then
+            If pNewCrDr = TransactionNatureEnum.Credit Or pNewCrDr = TransactionNatureEnum.Debit Then
                 sSql = "update dailytransactions set crdr=" & pNewCrDr & ",type=3,scrollid=" & pNewScrollID & " where branchcode=" & pBranchCode _
                     & " and trndate='" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and auto=" & pRecordNo
             Else

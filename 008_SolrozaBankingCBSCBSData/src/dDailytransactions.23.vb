@@ -351,7 +351,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("Status") = 0
 
             NewRow.Item("Type") = CInt(TrnTypeEnum.vDeposit)
-            NewRow.Item("CrDr") = CInt(CrDrEnum.Debit)
+            NewRow.Item("CrDr") = CInt(TransactionNatureEnum.Debit)
             NewRow.Item("Amount") = pAmount
             NewRow.Item("Particulars") = pDebitPart
             NewRow.Item("AcType") = pDebitAcType
@@ -420,7 +420,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("Status") = 0
 
             NewRow.Item("Type") = CInt(TrnTypeEnum.vDeposit)
-            NewRow.Item("CrDr") = CInt(CrDrEnum.Credit)
+            NewRow.Item("CrDr") = CInt(TransactionNatureEnum.Credit)
             NewRow.Item("Amount") = pAmount
             NewRow.Item("Particulars") = pCreditPart
             NewRow.Item("AcType") = pCreditAcType
@@ -468,7 +468,7 @@ Partial Public Class dDailytransactions
 
             ' The debit balance is updated before the credit balance. A failure on either side
             ' abandons the whole posting.
-            blnInsert = UpdateBalanceForBackDatedTrn(pDebitAcNo, pDebitAcType, pDebitAcCurr, pBranchCode, pTrnDate, CrDrEnum.Debit, pAmount, _
+            blnInsert = UpdateBalanceForBackDatedTrn(pDebitAcNo, pDebitAcType, pDebitAcCurr, pBranchCode, pTrnDate, TransactionNatureEnum.Debit, pAmount, _
                                                      pWorkingDate, pNode, pOpr, CN, Trans, blnValidateOnly, pSpr)
             ' sError is copied from ErrorStr, the class field, because the balance update reports
             ' its failure only through a False result.
@@ -479,7 +479,7 @@ Partial Public Class dDailytransactions
             End If
 
             blnInsert = UpdateBalanceForBackDatedTrn(pCreditAcNo, pCreditAcType, pCreditAcCurr, pBranchCode, pTrnDate, _
-                                                     CrDrEnum.Credit, pAmount, pWorkingDate, pNode, pOpr, CN, Trans, _
+                                                     TransactionNatureEnum.Credit, pAmount, pWorkingDate, pNode, pOpr, CN, Trans, _
                                                      blnValidateOnly, pSpr)
             If blnInsert = False Then
                 sError = Me.ErrorStr

@@ -66,7 +66,7 @@ Partial Public Class dDailytransactions
 
             ' Debits become negative and credits positive, so every later UPDATE simply adds
             ' decAmount. Example: a debit of 500 gives -500.
-            If pCrDr = CrDrEnum.Debit Then
+            If pCrDr = TransactionNatureEnum.Debit Then
                 decAmount = -pAmount
             Else
                 decAmount = pAmount
@@ -278,7 +278,7 @@ Partial Public Class dDailytransactions
                             dr.Item("Particulars") = strAlphacode + "Direct Supple Voucher"
                             dr.Item("AcType") = 1
                             ' Only debit vouchers get a ChequeDate.
-                            If pCrDr = CrDrEnum.Debit Then
+                            If pCrDr = TransactionNatureEnum.Debit Then
                                 dr.Item("ChequeDate") = pTrnDate
                             End If
                             dr.Item("VoucherTakenFrom") = VoucherTakenFromEnum.Vchr_Supp

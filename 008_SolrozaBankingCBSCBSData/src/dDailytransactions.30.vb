@@ -275,10 +275,10 @@ Partial Class dDailytransactions
                 pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 ' The HO leg here gets the opposite CrDr mapping from the party leg below, so the
                 ' two offset within the account's branch.
-                If Crdr < CreditDebitEnum.Credit Then
-                    pobjDB.dlyCrDr = CreditDebitEnum.Contra
+                If Crdr < TransactionNatureEnum.Credit Then
+                    pobjDB.dlyCrDr = TransactionNatureEnum.Contra
                 Else
-                    pobjDB.dlyCrDr = CreditDebitEnum.Transfer
+                    pobjDB.dlyCrDr = TransactionNatureEnum.Transfer
                 End If
 
                 pobjDB.dlyVoucherType = VoucherTypesEnum.InterBranch
@@ -324,10 +324,10 @@ Partial Class dDailytransactions
                 pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
 
                 pobjDB.dlyFundsTrf = BooleanEnum.NO
-                If Crdr < CreditDebitEnum.Credit Then
-                    pobjDB.dlyCrDr = CreditDebitEnum.Transfer
+                If Crdr < TransactionNatureEnum.Credit Then
+                    pobjDB.dlyCrDr = TransactionNatureEnum.Transfer
                 Else
-                    pobjDB.dlyCrDr = CreditDebitEnum.Contra
+                    pobjDB.dlyCrDr = TransactionNatureEnum.Contra
                 End If
 
                 If Not Proc_InsertDailyTrans_SP(pobjDB, cn, ctx) Then
@@ -399,7 +399,7 @@ Partial Class dDailytransactions
                 pobjDB.dlyBranchCode = pobjDB.BranchCode
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
 
-                pobjDB.dlyCrDr = CreditDebitEnum.Transfer
+                pobjDB.dlyCrDr = TransactionNatureEnum.Transfer
                 pobjDB.dlyTrnAmount = pobjDB.dlyTrnAmount
                 pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
 

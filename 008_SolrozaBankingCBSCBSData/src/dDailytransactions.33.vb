@@ -322,9 +322,9 @@ skipHOAccounts:
                     ' throughout. This account-branch HO leg is Credit_Cr for codes below 4 and
                     ' Debit_Dr otherwise. The customer voucher below takes the reverse, and the
                     ' transacting-branch HO leg keeps the original code.
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                 Else
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                 End If
                 'Bug 10942
                 pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
@@ -390,9 +390,9 @@ skipHOAccounts:
                     pobjDB.dlyParticulars = lstrParticulars & "-" & pobjDB.ATMAccountNumber.ToString
                 End If
                 If lint16crdr < 4 Then
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                 Else
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                 End If
                 blnSucessfull = CreateATMOnlineTransThroughSP(pobjDB, objConn, dbTransaction, strMsg)
                 If Not blnSucessfull Then
@@ -455,9 +455,9 @@ skipHOAccounts:
                     pobjDB.dlyValueDate = pobjDB.TrnDate
                     pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                     If lint16crdr < 4 Then
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                     Else
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                     End If
                     pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
@@ -580,10 +580,10 @@ skipcontra1:
                     pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                     If lint16crdr < 4 Then
                         'Bug 3224
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     Else
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                     End If
                     pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
@@ -635,10 +635,10 @@ skipcontra1:
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.No
                     If lint16crdr < 4 Then
                         'Bug 3224
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     Else
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     End If
                     ' Overrides the No set above, so this ATM account voucher is recorded as
@@ -717,10 +717,10 @@ skipcontra1:
                     pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                     pobjDB.dlyParticulars = lstrParticulars
                     If lint16crdr < 4 Then
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                     Else
-                        pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                        pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     End If
                     pobjDB.dlyChequeDate = pobjDB.TrnDate
@@ -747,10 +747,10 @@ skipcontra1:
                         pobjDB.dlyValueDate = pobjDB.TrnDate
                         pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                         If lint16crdr < 4 Then
-                            pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                            pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                         Else
-                            pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                            pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                         End If
                         pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
@@ -776,10 +776,10 @@ skipcontra1:
                         pobjDB.dlyValueDate = pobjDB.TrnDate
                         pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
                         If lint16crdr < 4 Then
-                            pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                            pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                         Else
-                            pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                            pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                         End If
                         pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
@@ -823,12 +823,12 @@ skipcontra:
                 ' swap, and Debit_Dr and Credit_Cr swap. Any other code is not remapped here.
                 If lint16crdr = EnumClass.CrDrTypesEnum.VirCR Then
                     pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Cr
-                ElseIf lint16crdr = EnumClass.CrDrTypesEnum.Debit_Dr Then
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Credit_Cr
+                ElseIf lint16crdr = EnumClass.TransactionNatureEnum.Debit Then
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                 ElseIf lint16crdr = EnumClass.CrDrTypesEnum.Debit_Cr Then
                     pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.VirCR
-                ElseIf lint16crdr = EnumClass.CrDrTypesEnum.Credit_Cr Then
-                    pobjDB.dlyCrDr = EnumClass.CrDrTypesEnum.Debit_Dr
+                ElseIf lint16crdr = EnumClass.TransactionNatureEnum.Credit Then
+                    pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                 End If
                 pobjDB.dlyTrnAmount = pobjDB.dlyTrnAmount 'Bug 2850
                 ' Codes 3 and 6 keep the customer voucher's scroll id and the caller's trn type.

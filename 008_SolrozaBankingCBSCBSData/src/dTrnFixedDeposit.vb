@@ -470,7 +470,7 @@ Public Class dTrnFixedDeposit
             End If
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,Scrollid,Auto" & _
                 " from " & sMthlyTrnTable & " where AcNo = " & pAcno & " and DepositNumber = " & pDepositNo & " and TrnDate = '" & GetDateStringForSQL(pTrnDate, False) & "'" & _
-                " and Type = 26 and CrDr = " & CrDrEnum.Credit
+                " and Type = 26 and CrDr = " & TransactionNatureEnum.Credit
             dt = OpenDataTable(sQuery, TableName, True)
             If dt Is Nothing Then
                 Return ""
@@ -499,7 +499,7 @@ Public Class dTrnFixedDeposit
             sTrnTable = ""
             sTrnTable = GetMthlyTrnForDate(pTrnDate)
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,CrDr,ScrollId from " & sTrnTable & " where TrnDate = '" & GetDateStringForSQL(CDate(pTrnDate), False) & "'" & _
-                " and CrDr = " & CrDrEnum.Credit & " and ScrollId = " & pScrollId
+                " and CrDr = " & TransactionNatureEnum.Credit & " and ScrollId = " & pScrollId
 
             dt = OpenDataTable(sQuery, TableName, True)
             GetIntPaidDtlsForAcNoDt = dt
@@ -522,7 +522,7 @@ Public Class dTrnFixedDeposit
             sTrnTable = ""
             sTrnTable = GetMthlyTrnForDate(pTrnDate)
             sQuery = " Select AcNo,DepositNumber,TrnDate,Amount,CrDr from " & sTrnTable & " where TrnDate = '" & GetDateStringForSQL(CDate(pTrnDate), False) & "'" & _
-            " and Amount =  " & pAmount & " and CrDr = " & CrDrEnum.Debit & " and ScrollId = " & pScrollId
+            " and Amount =  " & pAmount & " and CrDr = " & TransactionNatureEnum.Debit & " and ScrollId = " & pScrollId
 
             dt = OpenDataTable(sQuery, TableName, True)
             GetFDIntCrToAcNo = dt

@@ -248,9 +248,9 @@ Public Class dTrnNormalAscii
                                        dblPrimAcno & " AND " & GetIsNullForSQL() & "(T.InValid,0) = " & intValidInd
                 If blnIsPrimaryAc Then sQuery = sQuery & " AND T.Acno=" & dblPrimAcno
                 If iCrDrInd = 1 Then
-                    sQuery = sQuery & " AND T.CrDr=" & CrDrEnum.Debit
+                    sQuery = sQuery & " AND T.CrDr=" & TransactionNatureEnum.Debit
                 ElseIf iCrDrInd = 2 Then
-                    sQuery = sQuery & " AND T.CrDr=" & CrDrEnum.Credit
+                    sQuery = sQuery & " AND T.CrDr=" & TransactionNatureEnum.Credit
                 End If
                 sQuery = sQuery & " ORDER BY T.BatchSrNo"
                 dtTemp = OpenDataTable(sQuery, TableName)
