@@ -2749,11 +2749,6 @@ Public Class EnumClass
         Contra
     End Enum
 
-    Public Enum EnumTrnType
-        Debit
-        Credit
-    End Enum
-
     Public Enum EnumUserTransactions
         RecurringDepositMapping
     End Enum
@@ -4948,7 +4943,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionType
-        Transfer
         ContraCredit
         ContraDebit
         OutwardClearing
@@ -4962,7 +4956,7 @@ Public Class EnumClass
 
     Public Enum TransactionTypeEnum
         HO
-        Contra
+        Contra = 21
         Transfer
         LoanCharges
         GL
@@ -5003,23 +4997,19 @@ Public Class EnumClass
         CardIssueCharges
         ARSInwardCHQReturn
         Cr_Return
-        GeneralLedgerTrn
         GeneralTransaction
         InterBranch
         Other
         ttNarration
         ttInterestPayment
-        Contra
         CBINT
         JVTFR
         Provision
-        Transfer
         Cash_Deposit
         OtherRecovery
         Interest
         TDS
         IntRec7Dep
-        Clearing
         ttfLockerReceipt
         TransferDebit
         GovtChallan
@@ -5029,9 +5019,7 @@ Public Class EnumClass
         LoanEITransfer
         FreeFurnSupervision
         FDIXO
-        LoanRev
         BranchTrans
-        Cash
         Commission
     End Enum
 
@@ -5405,27 +5393,16 @@ Public Class EnumClass
         ClearingTransfer
         PayInstruments
         CashReceipt
-        CreditEntry
-        DebitEntry
-        eCredit
-        eDebit
         TransferOutClearing
-        LoanDisbReversal
         Sundries
         InterBankCredit
-        InterBranch
-        Cash
-        Clearing
         CardCTS
         vDeposit
     End Enum
 
     Public Enum TrnTypesEnum
         CashPayment
-        Charges
-        LoanCharges
         LoanInsuranceChg
-        Transfer
         NewLoanLedgerfees
     End Enum
 
@@ -5434,7 +5411,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum TrxType
-        Cash
         GL_AC_NO_CASH_TRN
     End Enum
 
@@ -6322,7 +6298,6 @@ Public Class EnumClass
         Cash = 1
         Clearing = 2
         Transfer = 3
-        ChargeTrn
     End Enum
 
     Public Enum EnumLoanBaseType
@@ -6736,11 +6711,6 @@ Public Class EnumClass
     Public Enum GetTransType
         Interest_Debit_Applied
         Transfer_to_Applied_Accounts
-    End Enum
-
-    Public Enum enuTrnType
-        TrnTypeInterestApply
-        TrnTypeContra
     End Enum
 
     Public Enum AccountTrnTypeEnum

@@ -95,7 +95,7 @@ Partial Public Class BusinessCommon
                                     Else
                                         .CrDr = TransactionNatureEnum.Debit
                                     End If
-                                    .TrnType = TrnTypesEnum.Charges
+                                    .TrnType = TransactionTypesEnum.Charges
                                     .Amount = decAmount
                                     If objChgDetails.ChargesType = 1 Then
                                         .Particulars = "Insurance Charges"
@@ -159,7 +159,7 @@ Partial Public Class BusinessCommon
                                 If objChgDetails.ChargesType = 1 Then
                                     .TrnType = TrnTypesEnum.LoanInsuranceChg
                                 Else
-                                    .TrnType = TrnTypesEnum.LoanCharges
+                                    .TrnType = TransactionTypeEnum.LoanCharges
                                 End If
                                 .Amount = decAmount
                                 ' Insurance charges under the insurance nature, and accounts whose

@@ -54,7 +54,7 @@ Partial Public Class bClearingTransactions
                     lgAcNo = .AcNo
                     .VoucherType = Me.VoucherType
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.ClearingModule
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit 'CrDr used to invert Dr to Cr
                     .Particulars = "Booking Clg Return Chgs,Clg Type:" & GetClearingTypeDescr(Me.ClgType)
                     .OperatorID = Me.OperatorID
@@ -153,7 +153,7 @@ Partial Public Class bClearingTransactions
                 .Amount = crTotalRtnClgAmt
                 .VoucherType = VoucherTypesEnum.PaymentVoucher
                 .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-                .TrnType = TransactionTypesEnum.GeneralLedgerTrn
+                .TrnType = TransactionTypeEnum.GL
                 .CrDr = TransactionNatureEnum.GLCredit
                 .Particulars = "Booking Clg Return, GL Entry"
                 .OperatorID = Me.OperatorID
@@ -204,7 +204,7 @@ Partial Public Class bClearingTransactions
             .Amount = crTotalRtnChgAmt
             .VoucherType = VoucherTypesEnum.PaymentVoucher
             .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-            .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
+            .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
             .CrDr = TransactionNatureEnum.PLCr
             .Particulars = "Clearing Cheque Return Charges"
             .OperatorID = Me.OperatorID

@@ -467,7 +467,7 @@ Public Class bClientShareTrans
                     ' and 9.26.
                     .Amount = intSharePurchase + intBrokerageAmount
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1
@@ -639,7 +639,7 @@ Public Class bClientShareTrans
                     .TrnDate = gWorkingDateOfHO
                     .Amount = intSharePurchase + intBrokerageAmount
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
-                    .TrnType = Enums.EnumClass.TransactionTypesEnum.Clearing
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
                     .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1

@@ -323,11 +323,11 @@ Partial Public Class bDailyTransactions
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0278"), CStr(mvarAmountDebitCredit))
 
                             If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                 mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
                                 mvarTokenID = mRenewToken
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                 mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             End If
 
@@ -344,7 +344,7 @@ Partial Public Class bDailyTransactions
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0279"), CStr(mvarAmountDebitCredit))
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     mvarAcNo = RemainAmtAcNo
                                     ' A liability target account is posted as
                                     ' AccountTransferToDemandLoan and any other account as a
@@ -361,7 +361,7 @@ Partial Public Class bDailyTransactions
                                     mOrgAcNo = AcNo
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0279"), CStr(mvarAmountDebitCredit))
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
 
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
@@ -443,7 +443,7 @@ Partial Public Class bDailyTransactions
                         mTotInterest = mvarAmount
                         mvarAmount = mRenewAmtFromIntPayable
                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                         If mInterestPayableAcno = 0 Then
                             mvarAcNo = mCrInterestAcno
@@ -500,9 +500,9 @@ Partial Public Class bDailyTransactions
                             End If
 
                             If mvarCrDr = EnumClass.TransactionNatureEnum.CashDeposit Or mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             End If
                             If mInterestPayableAcno = 0 Then
                                 mvarAcNo = mCrInterestAcno
@@ -516,7 +516,7 @@ Partial Public Class bDailyTransactions
                             If mOK Then
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     ' The account credit is net of maturity tax. Example: 700 - 70
                                     ' = 630.
                                     mvarAmount = mvarAmount - .TdsMaturity
@@ -532,7 +532,7 @@ Partial Public Class bDailyTransactions
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
 
@@ -598,9 +598,9 @@ Partial Public Class bDailyTransactions
                                 mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             End If
                             If mvarCrDr = EnumClass.TransactionNatureEnum.CashDeposit Or mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             End If
                             If mInterestPayableAcno = 0 Then
                                 mvarAcNo = mCrInterestAcno
@@ -614,7 +614,7 @@ Partial Public Class bDailyTransactions
                             If mOK Then
                                 If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     mvarAcNo = RemainAmtAcNo
                                     If gBaseType(mvarAcNo) = EnumClass.GLTypesEnum.ggLiability Then
                                         mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTransferToDemandLoan
@@ -628,7 +628,7 @@ Partial Public Class bDailyTransactions
                                 ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                     mOrgAcNo = AcNo
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
                                     mvarAcNo = mRemitAcno
 
@@ -681,7 +681,7 @@ Partial Public Class bDailyTransactions
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     Else
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
@@ -699,7 +699,7 @@ Partial Public Class bDailyTransactions
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                         mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
                                     Else
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     End If
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
@@ -789,7 +789,7 @@ Partial Public Class bDailyTransactions
                         mvarAuto = 0
                         mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTax
                         mvarAcNo = mCrInterestAcno
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarAcNo = mAcNo
                         mvarDepositNumber = mDepositNumber
@@ -882,7 +882,7 @@ Partial Public Class bDailyTransactions
                             ' A narration type from the previous leg is kept, so the PL leg stays
                             ' a narration on the deposit.
                             If mvarTrnType <> EnumClass.TransactionTypesEnum.ttNarration Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0289"), CStr(mAcNo), CStr(mDepositNumber))
                             mvarAmount = mvarInterestCreditToPL
@@ -907,7 +907,7 @@ Partial Public Class bDailyTransactions
                         'Debit Interest Debit Disc to Interest PL A/c Debit
                         If Not mvarInterestCreditToPL = 0 Then
                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                            mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0289"), CStr(mAcNo), CStr(mDepositNumber))
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
@@ -925,7 +925,7 @@ SkipInterestToPL:
                     'Debit Interest to Account
                     If Not mvarAmountDebitToAccount = 0 Then
                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mvarAmount = mvarAmountDebitToAccount
                         If mvarAmount > 0 Then
                             mvarAuto = 0
@@ -1020,10 +1020,10 @@ SkipInterestToPL:
                                 ' A DBNull interest-paid account becomes 0.
                                 mvarAcNo = CDbl(IIf(IsDBNull(.InterestPaidAccount), 0, .InterestPaidAccount))
                                 mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0290"), CStr(mAcNo), CStr(mDepositNumber))
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                 mvarAmount = ExcessInterest
                                 mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
 
                                 ' The GL leg must carry no deposit number. The number is stashed
                                 ' and put back, and mRegisterNumber is cleared so a later leg
@@ -1041,10 +1041,10 @@ SkipInterestToPL:
                                     If mOK Then
                                         mvarAcNo = mCrInterestAcno
                                         mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0290"), CStr(mAcNo), CStr(mDepositNumber))
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                         mvarAmount = ExcessInterest
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
 
                                         If mvarDepositNumber <> 0 Then
                                             mRegisterNumber = mvarDepositNumber
@@ -1057,7 +1057,7 @@ SkipInterestToPL:
 
                                     mvarAcNo = mCrInterestAcno
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0291"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                     ' Rule for the excess-interest payout amount, applied in the
                                     ' same order every time it repeats below. Use RemainAmt when
                                     ' it is smaller than the excess; otherwise the excess net of
@@ -1078,17 +1078,17 @@ SkipInterestToPL:
 
                                     If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
                                         mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                         mvarTokenID = mRenewToken
                                     ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     Else
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     End If
 
                                     If mvarDepositNumber <> 0 Then
@@ -1105,7 +1105,7 @@ SkipInterestToPL:
                                 ElseIf Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                     mvarAcNo = mCrInterestAcno
                                     mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0291"), CStr(mAcNo), CStr(mDepositNumber))
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.CASH
 
                                     ' Unlike the closing form above, a zero RemainAmt is skipped
                                     ' here. Example: excess 500, remain 0, tax 50 pays 450 instead
@@ -1121,7 +1121,7 @@ SkipInterestToPL:
                                     End If
 
                                     mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                     mvarTokenID = mRenewToken
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -1144,7 +1144,7 @@ SkipInterestToPL:
                                         End If
                                         If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.ACCOUNT Then
                                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                            mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                             mvarAcNo = RemainAmtAcNo
                                             If gBaseType(mvarAcNo) = EnumClass.GLTypesEnum.ggLiability Then
                                                 mvarVoucherType = EnumClass.VoucherTypesEnum.AccountTransferToDemandLoan
@@ -1159,7 +1159,7 @@ SkipInterestToPL:
                                         ElseIf RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CURRENTACCOUNT Then
                                             mOrgAcNo = AcNo
                                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                            mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                             mvarAcNo = mRemitAcno
                                             mvarVoucherType = EnumClass.VoucherTypesEnum.AccountCurrentDeposit
 
@@ -1222,10 +1222,10 @@ SkipInterestToPL:
                                 ' GL and mirrored as a narration on the deposit.
                                 If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
                                     mvarAcNo = mCrInterestAcno
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                 Else
                                     mvarAcNo = mCrInterestAcno
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                 End If
                                 mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
@@ -1293,7 +1293,7 @@ SkipInterestToPL:
                                 Else
                                     mvarAcNo = mCrInterestAcno
                                     mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
@@ -1374,7 +1374,7 @@ SkipInterestToPL:
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mvarAcNo))
                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If CBool(mvarInterestCreditToPayable) Then
@@ -1412,10 +1412,10 @@ SkipInterestToPL:
                                 mvarAmount = mvarInterestDebitToPayable
                                 If mInterestPayableAcno = 0 Or Not mInterestPayableAcno = mOdInterestAcNo Then
                                     If myAccount.DepositMaster.InterestAmount > myAccount.DepositMaster.InterestPaid And myAccount.DepositMaster.PreMatureInterest < myAccount.DepositMaster.InterestPaid And myAccount.DepositMaster.IsPreMature Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     ElseIf myAccount.DepositMaster.IsPreMature And myAccount.DepositMaster.PreMatureInterest < myAccount.DepositMaster.InterestAmount Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     Else
                                         mvarCrDr = mCrDr
@@ -1430,7 +1430,7 @@ SkipInterestToPL:
                             End If
                         ElseIf mInterestAccrued > 0 And mNature = 1 Then
                             mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                            mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                            mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                             If mInterestAccrued <= mvarInterestDebitToPayable Then
                                 mvarAmount = mInterestAccrued
                                 If mvarAmount > 0 Then
@@ -1468,7 +1468,7 @@ SkipInterestToPL:
 
                         If Not mvarInterestCreditToPL = 0 Then
                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                            mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                            mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             mvarAmount = mvarInterestCreditToPL
                             If mvarAmount > 0 Then
                                 mvarAuto = 0
@@ -1479,11 +1479,11 @@ SkipInterestToPL:
                         If Not mvarExcessInterestDebitToPayable = 0 Then
                             If RemainAmtPayMode = EnumClass.RemainAmtPayModeEnum.CASH Then
                                 mvarCrDr = EnumClass.TransactionNatureEnum.CashWithdrawal
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Cash
+                                mvarTrnType = EnumClass.TransactionTypeEnum.CASH
                                 mvarTokenID = mRenewToken
                             Else
                                 mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                                mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             End If
                             mvarAmount = mvarExcessInterestDebitToPayable
                             If mvarAmount > 0 Then
@@ -1508,7 +1508,7 @@ SkipInterestToPL:
                         mvarAcNo = mInterestPayableAcno
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mInterestPayableAcno))
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If Not mvarInterestProvisionCreditToPayable = 0 Then
@@ -1530,7 +1530,7 @@ SkipInterestToPL:
                         mvarAcNo = mCrInterestAcno
                         mvarDepositNumber = 0
                         mvarAcType = CShort(Me(mvarAcNo))
-                        mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                         mvarLedgerNumber = myAccount.Ledger
 
                         If Not mvarInterestProvisionCreditToPayable = 0 Then
@@ -1559,7 +1559,7 @@ SkipInterestToPL:
                     mvarDepositNumber = 0
                     mvarAcType = CShort(Me(mvarAcNo))
                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
-                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                     mvarAmount = mvarTaxAmount
                     mvarLedgerNumber = myAccount.Ledger
                     mvarAuto = 0
@@ -1575,7 +1575,7 @@ SkipInterestToPL:
                     mvarAcNo = mFreezeAmtAcNo
                     mvarDepositNumber = 0
                     mvarAcType = CShort(Me(mvarAcNo))
-                    mvarTrnType = EnumClass.TransactionTypesEnum.Transfer
+                    mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                     mvarLedgerNumber = myAccount.Ledger
                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
                     If Not mvarInterestCreditToPL = 0 Then

@@ -470,10 +470,10 @@ Partial Public Class bDailyTransactions
                             oDailyVch.CrDr = TransactionNatureEnum.Credit
                             oDailyVch.ScrollID = ScrollID
                             oDailyVch.TDBatchNumber = TDBatchNumber
-                            .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.CreditEntry
+                            .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TransactionTypeEnum.Credit
                         Else
                             oDailyVch.CrDr = TransactionNatureEnum.Debit
-                            .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.DebitEntry
+                            .TrnType = Solroza.Banking.CBS.Enums.EnumClass.TransactionTypeEnum.Debit
 
                         End If
 
@@ -520,10 +520,10 @@ Partial Public Class bDailyTransactions
                 oDailyVch.CrDr = TransactionNatureEnum.Credit
                 oDailyVch.ScrollID = ScrollID
                 oDailyVch.TDBatchNumber = TDBatchNumber
-                oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.CreditEntry
+                oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TransactionTypeEnum.Credit
             Else
                 oDailyVch.CrDr = TransactionNatureEnum.Debit
-                oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TrnTypeEnum.DebitEntry
+                oDailyVch.TrnType = Solroza.Banking.CBS.Enums.EnumClass.TransactionTypeEnum.Debit
 
             End If
             oDailyVch.VoucherTakenFrom = ModuleTypesEnum.RDIntOrAgentComm

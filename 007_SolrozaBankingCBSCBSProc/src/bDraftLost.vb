@@ -1612,7 +1612,7 @@ ExitProc:
                     .Particulars = "Charges Against StopPayment of DD "
                     .Amount = ChargesAmount
                     .TrnDate = FetchWorkingDate(BranchCode)
-                    .TrnType = Enums.EnumClass.TrnTypeEnum.eCredit
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.Credit
                     If DebitAcno = 0 Then
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Cash
                     Else
@@ -1656,7 +1656,7 @@ ExitProc:
 
                             .Amount = ChargesAmount
                             .TrnDate = FetchWorkingDate(BranchCode)
-                            .TrnType = Enums.EnumClass.TrnTypeEnum.eDebit
+                            .TrnType = Enums.EnumClass.TransactionTypeEnum.Debit
                             .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.DailyTransactions
                             .VoucherType = Enums.EnumClass.VoucherTypesEnum.NormalTJV
                             .BranchCode = BranchCode

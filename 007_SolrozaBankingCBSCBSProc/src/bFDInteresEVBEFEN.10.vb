@@ -244,7 +244,7 @@ ResumeHere:
 
                 If mIntRow.Item("AcNo") = 9999002001012 Then
                     With iDailyTransactions
-                        .TrnType = TransactionTypesEnum.Transfer
+                        .TrnType = TransactionTypeEnum.Transfer
                         .AcNo = mIntRow.Item("AcNo")
                         .DepositNumber = 0
                         .Particulars = " Interest Paid Reversal "
@@ -275,7 +275,7 @@ ResumeHere:
                     With iDailyTransactions
                         .CrDr = TransactionNatureEnum.Credit
                         .DepositNumber = mIntRow.Item("DepositNumber")
-                        .TrnType = TransactionTypesEnum.Transfer
+                        .TrnType = TransactionTypeEnum.Transfer
                         .AcNo = mIntRow.Item("AcNo")
                         .TrnDate = WorkingDate
                         .Amount = mIntRow.Item("Amount")

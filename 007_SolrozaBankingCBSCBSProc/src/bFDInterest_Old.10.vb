@@ -218,7 +218,7 @@ FD:
                     " For Amount " & rsrow("Amount"))
 
                     If rsrow("AcNo") = 9999002001012 Then
-                        .TrnType = TransactionTypesEnum.Contra
+                        .TrnType = TransactionTypeEnum.Contra
                         .AcNo = CDbl(rsrow("AcNo"))
                         .DepositNumber = 0
                         .Particulars = " Interest Paid Reversal "
@@ -246,7 +246,7 @@ FD:
 
                             .CrDr = TransactionNatureEnum.Credit
                             .DepositNumber = rsrow("DepositNumber")
-                            .TrnType = TransactionTypesEnum.Contra
+                            .TrnType = TransactionTypeEnum.Contra
                             .AcNo = CDbl(rsrow("AcNo"))
                             .TrnDate = WorkingDate
                             .Amount = CDec(rsrow("Amount"))

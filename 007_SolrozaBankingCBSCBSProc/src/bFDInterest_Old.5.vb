@@ -490,7 +490,7 @@ Partial Public Class bFDInterest_Old
 
             With objDailyTrn
 
-                .TrnType = TransactionTypesEnum.Transfer
+                .TrnType = TransactionTypeEnum.Transfer
 
 
                 ' A value of 1 selects the interest paid account, 2 the interest payable account

@@ -165,7 +165,7 @@ Partial Public Class bFDInterest_Old
                             .CrDr = TransactionNatureEnum.Debit
                             .DepositNumber = 0
                             .Particulars = " Tax Payable - by party " & Me.objDeposit.Acno & "/" & Me.objDeposit.DepositNumber
-                            .TrnType = TransactionTypesEnum.Transfer
+                            .TrnType = TransactionTypeEnum.Transfer
                             .AcNo = mIntPayableAc
                             .ScrollID = vlngDailyScrollId
                             .TrnProcessType = TransProcessEnum.Posting

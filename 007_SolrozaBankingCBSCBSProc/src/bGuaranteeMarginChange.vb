@@ -703,7 +703,7 @@ Public Class bGuaranteeMarginChange
                         .AcNo = mCustomerAc
                         .BranchCode = BranchCode
                         .TrnDate = FetchWorkingDate(BranchCode)
-                        .TrnType = TransactionTypesEnum.Transfer
+                        .TrnType = TransactionTypeEnum.Transfer
                         .CrDr = TransactionNatureEnum.Credit
                         .Particulars = "Bank Guarantee Additional Chg For Ac No " & AcNo.ToString & " | " & "Guarantee Sr. No " & GuaranteeNo.ToString
                         .SystemGenerated = 1
@@ -735,7 +735,7 @@ Public Class bGuaranteeMarginChange
                         .AcNo = ChargeVoucher
                         .BranchCode = BranchCode
                         .TrnDate = FetchWorkingDate(BranchCode)
-                        .TrnType = TransactionTypesEnum.Transfer
+                        .TrnType = TransactionTypeEnum.Transfer
                         .CrDr = TransactionNatureEnum.Debit
                         .Particulars = "Bank Guarantee Additional Chg For Ac No " & AcNo.ToString & " | " & "Guarantee Sr. No " & GuaranteeNo.ToString
                         .SystemGenerated = 1
@@ -794,7 +794,7 @@ Public Class bGuaranteeMarginChange
                 .BranchCode = pBranchId
                 .CrDr = mCrDrType
                 .AcType = mAcType
-                .TrnType = TransactionTypesEnum.Transfer
+                .TrnType = TransactionTypeEnum.Transfer
                 .Particulars = mParticulars
                 .EntryNode = mEntryNode
                 .Authorised = AuthorisedEnum.Authorised

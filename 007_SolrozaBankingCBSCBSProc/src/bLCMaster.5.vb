@@ -76,7 +76,7 @@ Partial Public Class bLCMaster
                 .BranchCode = pBranchId
                 .CrDr = mCrDrType
                 .AcType = mAcType
-                .TrnType = TransactionTypesEnum.Clearing
+                .TrnType = TransactionTypeEnum.CLEARING
                 .Particulars = mParticulars
                 .EntryNode = mTerminalId
                 .Authorised = TrueFalseEnum.Yes

@@ -634,7 +634,7 @@ Public Class bLoanPrecloser
                 ' The posted amount is the cleared cheque's amount, not this record's Amount.
                 .Amount = objClgTrn.Amount
                 .BranchCode = objClgTrn.BranchCode
-                .TrnType = TransactionTypesEnum.Transfer
+                .TrnType = TransactionTypeEnum.Transfer
                 .Particulars = "Loan Precloser Against Clg Chq No:" & objClgTrn.ChequeNumber
                 .TrnDate = pWorkingDate
                 .EntryNode = objClgTrn.EntryNode

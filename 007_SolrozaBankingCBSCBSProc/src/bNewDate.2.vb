@@ -100,7 +100,7 @@ Partial Public Class bNewDate
                             Amount = .DepositAmount - .PartWithdrawal
                             DepositNumber = .DepositNumber
                             BranchCode = .BranchCode
-                            CreditDebit = EnumTrnType.Debit
+                            CreditDebit = TransactionTypeEnum.Debit
                             TrnType = TransactionTypeEnum.Transfer
                             Particulars = "Renewal done on Request"
                             LedgerNumber = objDaily.Accounts.Ledger
@@ -133,7 +133,7 @@ Partial Public Class bNewDate
                                         ' deposit.
                                         DepositNumber = 0
                                         BranchCode = .BranchCode
-                                        CreditDebit = EnumTrnType.Credit
+                                        CreditDebit = TransactionTypeEnum.Credit
                                         TrnType = TransactionTypeEnum.Transfer
                                         Particulars = "Interest For Deposit " & .Acno & "/" & .DepositNumber
                                         VoucherType = VoucherTypeEnum.ContraVoucher
@@ -278,7 +278,7 @@ Partial Public Class bNewDate
                             DepositNumber = .DepositNumber
                             AcNo = .Acno
                             BranchCode = .BranchCode
-                            CreditDebit = EnumTrnType.Credit
+                            CreditDebit = TransactionTypeEnum.Credit
                             TrnType = TransactionTypeEnum.Transfer
                             Amount = dblrenewalPamt
                             Particulars = "Renewal OF " & rsMain.Rows(intCount).Item("DepositNumber") & " for " & .DepositNumber

@@ -139,7 +139,7 @@ Partial Public Class bNewDate
                             TransferBatchNumber = 0
                             TDBatchNumber = 0
 
-                            TrnType = EnumClass.TransactionType.Transfer
+                            TrnType = EnumClass.TransactionTypeEnum.Transfer
                             AcNo = .Acno
                             DepositNumber = .DepositNumber
                             BranchCode = .BranchCode
@@ -169,7 +169,7 @@ Partial Public Class bNewDate
                                 AcNo = AcType
                                 DepositNumber = 0
                                 CreditDebit = EnumClass.TransactionNatureEnum.Credit
-                                TrnType = EnumClass.TransactionType.Transfer
+                                TrnType = EnumClass.TransactionTypeEnum.Transfer
                                 Amount = deciNetAmount
                                 Particulars = "Amt trfr from " & dblAcNo & "/" & intMaturityDepNo
                                 LedgerNumber = objDaily.Accounts.Ledger
@@ -198,7 +198,7 @@ Partial Public Class bNewDate
                                         AcNo = rsCr.Rows(intCrCntr)("PayToAcno")
                                         DepositNumber = 0
                                         CreditDebit = EnumClass.TransactionNatureEnum.Credit
-                                        TrnType = EnumClass.TransactionType.Transfer
+                                        TrnType = EnumClass.TransactionTypeEnum.Transfer
                                         ' Int(x + 0.5) rounds each share half up to a whole unit.
                                         ' For example, a net of 10000 split 33.33/33.33/33.34
                                         ' gives 3333 and 3333, and the last row then takes the
@@ -293,7 +293,7 @@ Partial Public Class bNewDate
                             DepositNumber = .DepositNumber
                             BranchCode = .BranchCode
                             CreditDebit = EnumClass.TransactionNatureEnum.Debit
-                            TrnType = EnumClass.TransactionType.Transfer
+                            TrnType = EnumClass.TransactionTypeEnum.Transfer
                             VoucherType = EnumClass.TransferScroll.FDPayment
                             Particulars = "FD Auto Renewal"
                             TransferBatchNumber = 0
@@ -461,7 +461,7 @@ Partial Public Class bNewDate
                             AcNo = .Acno
                             BranchCode = .BranchCode
                             CreditDebit = EnumClass.TransactionNatureEnum.Credit
-                            TrnType = EnumClass.TransactionType.Transfer
+                            TrnType = EnumClass.TransactionTypeEnum.Transfer
                             Particulars = "Renewal OF " & rsMain.Rows(intcntr)("DepositNumber") & " for " & .DepositNumber
                             LedgerNumber = objDaily.Accounts.Ledger
                             VoucherType = EnumClass.TransferScroll.Auto

@@ -200,7 +200,7 @@ Partial Public Class bNpaCal
                         .BranchCode = gBranchCode(pAcno)
                         .TrnDate = pWorkingDate
                         .CrDr = TransactionNatureEnum.Credit
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = decInt7
                         .AcType = Me.gAccountType(.AcNo)
                         .Particulars = "NPA code -" & pNPACode & " inerest accrual Reverse Voucher For" & pAcno
@@ -326,7 +326,7 @@ Partial Public Class bNpaCal
                         .BranchCode = gBranchCode(dblAcNo)
                         .TrnDate = pWorkingDate
                         .CrDr = TransactionNatureEnum.Debit
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = dblGuaranteeAmount
                         .AcType = Me.gAccountType(.AcNo)
                         .VoucherType = VoucherTypesEnum.Normal
@@ -438,7 +438,7 @@ Partial Public Class bNpaCal
                             .CrDr = TransactionNatureEnum.Credit
                         End If
                         .TrnDate = pWorkingDate
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .VoucherType = VoucherTypesEnum.Normal
                         .VoucherTakenFrom = ModuleTypesEnum.PopGenerated
                         .Particulars = "Interest Received Reversed Against Party A/c# " & pAcno
@@ -466,7 +466,7 @@ Partial Public Class bNpaCal
                         Else
                             .CrDr = TransactionNatureEnum.Credit
                         End If
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = pInterestAmount
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Credit Against Party A/c# " & pAcno
@@ -481,7 +481,7 @@ Partial Public Class bNpaCal
                         Else
                             .CrDr = TransactionNatureEnum.Debit
                         End If
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = pInterestAmount
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Debit Against Party A/c# " & pAcno
@@ -493,7 +493,7 @@ Partial Public Class bNpaCal
                         Else
                             .CrDr = TransactionNatureEnum.Debit
                         End If
-                        .TrnType = TransactionTypesEnum.Clearing
+                        .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = pInterestAmount
                         .TrnProcessType = TransProcessEnum.DayEndProcess
                         .Particulars = "Receivable Interest Debit Against Party A/c# " & pAcno

@@ -364,7 +364,7 @@ Partial Public Class bStandingInstruction
                             bDailyTrans.EntryNode = NodeID
                             bDailyTrans.OperatorID = UserId
                             bDailyTrans.Supervisor = UserId
-                            bDailyTrans.TrnType = TransactionTypesEnum.Transfer
+                            bDailyTrans.TrnType = TransactionTypeEnum.Transfer
                             bDailyTrans.SystemGenerated = 1
                             bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
                             bDailyTrans.BranchCode = rowSI("BranchCode")
@@ -689,7 +689,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.Amount = rowSI("SIcharges")
                                     bDailyTrans.AcNo = rowSI("DebitAcno")
                                     bDailyTrans.BranchCode = rowSI("BranchCode")
-                                    bDailyTrans.TrnType = TransactionTypesEnum.Transfer
+                                    bDailyTrans.TrnType = TransactionTypeEnum.Transfer
                                     bDailyTrans.AcType = bDailyTrans.Accounts.AcType
                                     bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                     bDailyTrans.CrDr = TransactionNatureEnum.tnfCredit
@@ -722,7 +722,7 @@ Partial Public Class bStandingInstruction
                                     bDailyTrans.AcNo = plAcNoForSICharges
                                     bDailyTrans.BranchCode = rowSI("BranchCode")
                                     bDailyTrans.AcType = Me(plAcNoForSICharges)
-                                    bDailyTrans.TrnType = TransactionTypesEnum.Transfer
+                                    bDailyTrans.TrnType = TransactionTypeEnum.Transfer
                                     bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                                     bDailyTrans.CrDr = TransactionNatureEnum.tnfDebit
                                     bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Charges"
@@ -801,7 +801,7 @@ GoForNextBlock:
                             bDailyTrans.AcNo = rowSI("DebitAcno")
                             bDailyTrans.BranchCode = rowSI("BranchCode")
                             bDailyTrans.AcType = Me(rowSI("DebitAcno"))
-                            bDailyTrans.TrnType = TransactionTypesEnum.Transfer
+                            bDailyTrans.TrnType = TransactionTypeEnum.Transfer
                             bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                             bDailyTrans.CrDr = TransactionNatureEnum.tnfCredit
                             bDailyTrans.Particulars = "SI No.: " & rowSI("Code") & " SI Unexecution Charges"
@@ -812,7 +812,7 @@ GoForNextBlock:
                             bDailyTrans.Amount = rowSI("UnExecutionChg")
                             bDailyTrans.AcNo = plAcNoForSICharges
                             bDailyTrans.BranchCode = rowSI("BranchCode")
-                            bDailyTrans.TrnType = TransactionTypesEnum.Transfer
+                            bDailyTrans.TrnType = TransactionTypeEnum.Transfer
                             bDailyTrans.AcType = Me(plAcNoForSICharges)
                             bDailyTrans.LedgerNumber = bDailyTrans.Accounts.Ledger
                             bDailyTrans.CrDr = TransactionNatureEnum.tnfDebit

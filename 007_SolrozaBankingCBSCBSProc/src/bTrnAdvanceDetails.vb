@@ -437,7 +437,7 @@ Public Class bTrnAdvanceDetails
                 With objTrn
                     .AcType = gAccountType(objAcMAster.Acno)
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TrnTypesEnum.Transfer
+                    .TrnType = TransactionTypeEnum.Transfer
                     .AcNo = objAcMAster.Acno
                     .BranchCode = objDaily.BranchCode
                     .Particulars = Particulars
@@ -447,7 +447,7 @@ Public Class bTrnAdvanceDetails
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
                 bCrDr = TransactionNatureEnum.Credit
-                bTrnType = TrnTypesEnum.Transfer
+                bTrnType = TransactionTypeEnum.Transfer
             End If
 
             objGlPl = New bGLPL

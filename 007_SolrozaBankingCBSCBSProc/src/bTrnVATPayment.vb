@@ -471,7 +471,7 @@ Public Class bTrnVatPayment
                 If pIsPayByBCPO = True Then
                     .TrnType = TransactionTypesEnum.GovtChallan
                 Else
-                    .TrnType = TransactionTypesEnum.Transfer
+                    .TrnType = TransactionTypeEnum.Transfer
                 End If
                 If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                     Return False

@@ -73,7 +73,7 @@ Partial Public Class uCleringTransactions
                                         .InitTrn()
                                         .AcNo = objRow("Acno")
                                         .CrDr = EnumClass.TransactionNatureEnum.Debit
-                                        .TrnType = TransactionTypesEnum.Clearing
+                                        .TrnType = TransactionTypeEnum.CLEARING
                                         .Amount = objRow("Amount")
                                         .Particulars = objRow("Particulars")
                                         .VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher
@@ -97,7 +97,7 @@ Partial Public Class uCleringTransactions
                                         ' same amount debited above, so the two saved legs
                                         ' balance.
                                         .CrDr = EnumClass.TransactionNatureEnum.Credit
-                                        .TrnType = TransactionTypesEnum.Clearing
+                                        .TrnType = TransactionTypeEnum.CLEARING
                                         .Amount = objRow("Amount")
                                         .Particulars = objRow("Particulars")
                                         .VoucherType = EnumClass.VoucherTypesEnum.ClearingVoucher

@@ -191,21 +191,21 @@ Partial Public Class uDailyTransactions
                         ' way.
                         Select Case CrDr
                             Case TransactionNatureEnum.Credit, TransactionNatureEnum.GLCredit
-                                If Accounts.BaseType = 5 And TrnType <> TrnTypeEnum.LoanDisbReversal Then ''Update Loan Transactions
+                                If Accounts.BaseType = 5 And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then ''Update Loan Transactions
                                     UpdateLoanTranasaction()
                                 End If
 
-                                If Accounts.BaseType = 5 And TrnType = TrnTypeEnum.LoanDisbReversal Then ''Update Loan Transactions
+                                If Accounts.BaseType = 5 And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then ''Update Loan Transactions
                                     UpdateLoanReversalTransactions()
                                 End If
 
                             Case TransactionNatureEnum.Debit, TransactionNatureEnum.LoanRecovery, TransactionNatureEnum.GLDebit
-                                If Accounts.BaseType = 5 And TrnType <> TrnTypeEnum.LoanDisbReversal Then ''Update Loan Transactions
+                                If Accounts.BaseType = 5 And TrnType <> TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then ''Update Loan Transactions
                                     UpdateLoanTranasaction()
                                 End If
 
                                 'Reverse Loan Recovery
-                                If Accounts.BaseType = 5 And TrnType = TrnTypeEnum.LoanDisbReversal Then ''Update Loan Transactions
+                                If Accounts.BaseType = 5 And TrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then ''Update Loan Transactions
                                     UpdateLoanReversalTransactions()
                                 End If
                         End Select

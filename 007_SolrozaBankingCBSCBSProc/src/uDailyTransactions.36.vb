@@ -103,7 +103,7 @@ Partial Public Class uDailyTransactions
                     If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
                         mvarTrnType = TrnTypeEnum.InterBankCredit
                     Else
-                        mvarTrnType = TrnTypeEnum.InterBranch
+                        mvarTrnType = TransactionTypesEnum.InterBranch
                     End If
 
                     '3.1 Generates Debit to Branch Ho Ac No = LNK Account.
@@ -197,7 +197,7 @@ Partial Public Class uDailyTransactions
                             ' Only Cash, Clearing and CardCTS keep the original transaction type
                             ' on the customer-account entry. Any other value, including 0, is
                             ' posted as Sundries.
-                            If pOrgTrnType <> 0 And (pOrgTrnType = TrnTypeEnum.Cash Or pOrgTrnType = TrnTypeEnum.Clearing Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
+                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
                                 mvarTrnType = pOrgTrnType
                             Else
                                 mvarTrnType = TrnTypeEnum.Sundries
@@ -294,7 +294,7 @@ Partial Public Class uDailyTransactions
                         If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
                             mvarTrnType = TrnTypeEnum.InterBankCredit
                         Else
-                            mvarTrnType = TrnTypeEnum.InterBranch
+                            mvarTrnType = TransactionTypesEnum.InterBranch
                         End If
                         Me.mvarParticulars = "A/c No: " & pAcno & " " & pParticulars & " Trn Taken Br:" & pTrnHostBr & " Trn To Br:" & pAcHostBr
                         If GetBankNature() = BankNatureEnum.Imprest Then
@@ -376,7 +376,7 @@ Partial Public Class uDailyTransactions
                             Me.mvarDepositNumber = intDepNo
                             Me.mvarWorkingBalance = decWorkingBal
 
-                            If pOrgTrnType <> 0 And (pOrgTrnType = TrnTypeEnum.Cash Or pOrgTrnType = TrnTypeEnum.Clearing Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
+                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
                                 mvarTrnType = pOrgTrnType
                             Else
                                 mvarTrnType = TrnTypeEnum.Sundries
@@ -509,7 +509,7 @@ Partial Public Class uDailyTransactions
                                     If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
                                         mvarTrnType = TrnTypeEnum.InterBankCredit
                                     Else
-                                        Me.mvarTrnType = TrnTypeEnum.InterBranch
+                                        Me.mvarTrnType = TransactionTypesEnum.InterBranch
                                     End If
 
                                     ' The two head-office entries at branch outAcTypeCode take
@@ -541,7 +541,7 @@ Partial Public Class uDailyTransactions
                                         If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
                                             mvarTrnType = TrnTypeEnum.InterBankCredit
                                         Else
-                                            Me.mvarTrnType = TrnTypeEnum.InterBranch
+                                            Me.mvarTrnType = TransactionTypesEnum.InterBranch
                                         End If
                                         If pintOrgCrDr > 3 Then
                                             Me.mvarCrDr = TransactionNatureEnum.Withdrawal

@@ -903,7 +903,7 @@ Partial Public Class uDailyTransactions
 
                         If (mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Or _
                                 mvarVoucherType = VoucherTypesEnum.LoanRecovery Or _
-                                mvarVoucherType = VoucherTypesEnum.LoanDisbursementMortgage) And Not mvarTrnType = TransactionTypesEnum.LoanRev Then
+                                mvarVoucherType = VoucherTypesEnum.LoanDisbursementMortgage) And Not mvarTrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal Then
                             'TRANSACTIONS NOT NEEDED TO BE UPDATED IF LOAN ACTRANSFER CREDIT SIDE TRNS BASE TYPE IS L THROUGH D/T SCREEN
 
                             If Not mvarLoanBreakUpDetails = "" And mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
@@ -946,7 +946,7 @@ Partial Public Class uDailyTransactions
                     End If
 
                     ' Loan reversal updates run only for online postings on coin passing.
-                    If mvarBaseType = BaseTypeEnum.LoanAccounts And mvarTrnType = TransactionTypesEnum.LoanRev And Not mvarOffLineInd = OffLineIndEnum.OffLine And TrnProcessType = TransProcessEnum.CoinTran Then
+                    If mvarBaseType = BaseTypeEnum.LoanAccounts And mvarTrnType = TransactionTypeEnum.Loan_Amout_withdrawal_Reversal And Not mvarOffLineInd = OffLineIndEnum.OffLine And TrnProcessType = TransProcessEnum.CoinTran Then
                         blnReturn = UpdateLoanRevTransactionsFromAutho()
                     End If
 

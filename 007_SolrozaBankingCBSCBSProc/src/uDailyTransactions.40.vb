@@ -33,7 +33,7 @@ Partial Public Class uDailyTransactions
                 .TrnDate = dtWorkingdate
                 .Amount = objLoanAdv.Charges
                 .CrDr = EnumClass.TransactionNatureEnum.Credit
-                .TrnType = EnumClass.TrxType.Cash
+                .TrnType = EnumClass.TransactionTypeEnum.CASH
                 .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                 .OperatorID = Supervisor
@@ -103,7 +103,7 @@ Partial Public Class uDailyTransactions
                     .TrnDate = dtWorkingdate
                     .Amount = objLoanPreCloser.Charges
                     .CrDr = EnumClass.TransactionNatureEnum.Credit
-                    .TrnType = EnumClass.TrxType.Cash
+                    .TrnType = EnumClass.TransactionTypeEnum.CASH
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                     .OperatorID = Supervisor
@@ -143,7 +143,7 @@ Partial Public Class uDailyTransactions
                     .TrnDate = dtWorkingdate
                     .Amount = objLoanPreCloser.PrecloserCharges
                     .CrDr = EnumClass.TransactionNatureEnum.Credit
-                    .TrnType = EnumClass.TrxType.Cash
+                    .TrnType = EnumClass.TransactionTypeEnum.CASH
                     .VoucherType = EnumClass.VoucherTypesEnum.GeneralCharges
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.LoanModule
                     .OperatorID = Supervisor
@@ -380,7 +380,7 @@ Partial Public Class uDailyTransactions
                     .TrnDate = mvarTrnDate
                     .Amount = objCBills.MarginAmount
                     .CrDr = EnumClass.TransactionNatureEnum.Credit
-                    .TrnType = EnumClass.TrxType.Cash
+                    .TrnType = EnumClass.TransactionTypeEnum.CASH
                     .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSBills
                     .OperatorID = mSupervisor
@@ -465,7 +465,7 @@ Partial Public Class uDailyTransactions
                     .TrnDate = mvarTrnDate
                     .Amount = dblInterest
                     .CrDr = EnumClass.TransactionNatureEnum.Credit
-                    .TrnType = EnumClass.TrxType.Cash
+                    .TrnType = EnumClass.TransactionTypeEnum.CASH
                     .VoucherType = EnumClass.VoucherTypesEnum.Adjustment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSBills
                     .OperatorID = mSupervisor

@@ -381,9 +381,9 @@ skipHOAccounts:
                 ' other cases are posted as Transfer.
                 If intBankNature = EnumClass.BankNatureEnum.MelvoNor AndAlso pobjDB.dlyVoucherTakenFrom = EnumClass.ModuleTypesEnum.InterBranchATMCardsTrn Then
                     ' CAD(CUG)
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.Contra
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.Contra
                 Else
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.Transfer
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.Transfer
                 End If
                 pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.No
                 If gBranchCode(pobjDB.ATMAccountNumber) <> 9999 Then
@@ -628,9 +628,9 @@ skipcontra1:
                     pobjDB.dlyValueDate = ldtDefaultValueDate
                     If intBankNature = EnumClass.BankNatureEnum.MelvoNor AndAlso pobjDB.dlyVoucherTakenFrom = EnumClass.ModuleTypesEnum.InterBranchATMCardsTrn Then
                         ' CAD(CUG)
-                        pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.Contra
+                        pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.Contra
                     Else
-                        pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.Transfer
+                        pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.Transfer
                     End If
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.No
                     If lint16crdr < 4 Then

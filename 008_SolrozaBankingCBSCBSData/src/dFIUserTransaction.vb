@@ -219,7 +219,7 @@ LBL_InsertTrans:
                 pobjDB.dlyScrollID = 0
                 pobjDB.dlySystemGenerated = 1
                 pobjDB.dlyValueDate = pobjDB.TrnDate
-                pobjDB.dlyTrnType = TransactionTypesEnum.Transfer
+                pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 ' Debit/credit codes below 4 and codes from 4 up are treated as opposite sides.
                 ' Worked example with caller CrDr 1: the HO leg posts 6, the party leg posts 3,
                 ' the host-branch leg keeps 1, and the teller leg posts 4.
@@ -333,7 +333,7 @@ LBL_InsertTrans:
                 pobjDB.dlyTrnDate = pobjDB.TrnDate
                 pobjDB.dlyBranchCode = pobjDB.BranchCode
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
-                pobjDB.dlyTrnType = TransactionTypesEnum.Cash
+                pobjDB.dlyTrnType = TransactionTypeEnum.CASH
                 pobjDB.dlyCrDr = CrDr
                 pobjDB.dlyTrnAmount = PtrCommissionAmt
                 pobjDB.dlyScrollID = 0
@@ -816,7 +816,7 @@ LBL_InsertTran:
 
                 pobjDB.dlySystemGenerated = 1
                 pobjDB.dlyValueDate = pobjDB.TrnDate
-                pobjDB.dlyTrnType = TransactionTypesEnum.Transfer
+                pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 If CrDr < 4 Then
                     pobjDB.dlyCrDr = 6
                 Else
@@ -859,7 +859,7 @@ LBL_InsertTran:
                 If pobjDB.dlyVoucherTakenFrom = ModuleTypesEnum.FIUser AndAlso TrnType > 0 Then
                     pobjDB.dlyTrnType = TrnType
                 Else
-                    pobjDB.dlyTrnType = TransactionTypesEnum.Transfer
+                    pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 End If
 
                 pobjDB.dlyFundsTrf = 0
@@ -894,7 +894,7 @@ LBL_InsertTran:
                 pobjDB.dlyVoucherType = VoucherTypesEnum.Voucher
                 pobjDB.dlyVoucherTakenFrom = VoucherTakenFrom
                 If pobjDB.dlyVoucherTakenFrom = ModuleTypesEnum.FIUser AndAlso TrnType > 0 Then
-                    pobjDB.dlyTrnType = TransactionTypesEnum.Transfer
+                    pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 Else
                     pobjDB.dlyTrnType = TrnType
                 End If
@@ -945,7 +945,7 @@ LBL_InsertTran:
                 If pobjDB.dlyVoucherTakenFrom = ModuleTypesEnum.FIUser AndAlso TrnType > 0 Then
                     pobjDB.dlyTrnType = TrnType
                 Else
-                    pobjDB.dlyTrnType = TransactionTypesEnum.Transfer
+                    pobjDB.dlyTrnType = TransactionTypeEnum.Transfer
                 End If
 
                 pobjDB.dlyTDBatchNo = lintTDBatchNumber
