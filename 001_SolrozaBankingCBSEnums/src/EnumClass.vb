@@ -590,16 +590,6 @@ Public Class EnumClass
         StopPayRvFC
     End Enum
 
-    Public Enum AuthOptionsEnum
-        Passed
-        Reject
-    End Enum
-
-    Public Enum AuthorisationStatusEnum
-        AuthorisationComplete
-        AuthorisationRejected
-    End Enum
-
     Public Enum AuthorisationTypeEnum
         Authorised
     End Enum
@@ -610,20 +600,11 @@ Public Class EnumClass
         UNAUTHORISED_MODIFIED = 2
     End Enum
 
-    Public Enum AuthorisedStatusEnum
-        enuNoAuthorisation
-    End Enum
-
     Public Enum AuthoriseStatusEnum
-        Pending
-        Authorised
-        Pending_Auth
+        Authorised = 1
         Unauthorised
         Confirmed
-        IsAuthorise
         NotInitialize
-        Whom
-        ByWhom
     End Enum
 
     Public Enum AuthorityToOperateEnum
@@ -631,17 +612,9 @@ Public Class EnumClass
         NPA
     End Enum
 
-    Public Enum AuthorizationEnum
-        SupAuthorised
-        eAuthorized
-        eRecordPassed
-    End Enum
-
     Public Enum AuthStatusEnum
-        AS_Authorised
-        AS_Rejected
-        Pending
-        HoldForReversal
+        Pending = 0
+        HoldForReversal = 1
         Reject
     End Enum
 
@@ -1538,11 +1511,6 @@ Public Class EnumClass
         CashReceipt
     End Enum
 
-    Public Enum CBSAuthorisationEnum
-        Unauthorised
-        Authorised
-    End Enum
-
     Public Enum CBSBankTypeEnum
         HO
     End Enum
@@ -1960,7 +1928,6 @@ Public Class EnumClass
 
     Public Enum CommonStatusEnum
         comModified
-        comReturned
     End Enum
 
     Public Enum CoreBankingEnum
@@ -2043,10 +2010,6 @@ Public Class EnumClass
         Society
         Minor
         StaffAccount
-    End Enum
-
-    Public Enum DailyDailyTransAuthorizationEnum
-        Authorised
     End Enum
 
     Public Enum DailyDepEntryStateEnum
@@ -2888,11 +2851,6 @@ Public Class EnumClass
         NotFundTrfTransaction
     End Enum
 
-    Public Enum GeneralStatusEnum
-        Yes
-        No
-    End Enum
-
     Public Enum GetRecordConditionEnum
         gRecLE
         GetRecord_ForUpdate
@@ -3037,9 +2995,7 @@ Public Class EnumClass
     Public Enum IBCStatusEnum
         Dishonoured
         Transfer
-        Accepted
         Cancelled
-        Remitted
     End Enum
 
     Public Enum IBITOrgRespEnum
@@ -4489,11 +4445,6 @@ Public Class EnumClass
         UserCode
     End Enum
 
-    Public Enum SBAuthorisationStatus
-        Not_Authorised
-        Authorised
-    End Enum
-
     Public Enum SchemeBaseTypeEnum
         GlAdvancePL
         AbstractAnnuity
@@ -4579,21 +4530,12 @@ Public Class EnumClass
         Rejected
         Authorised
         Closed
-        Posted
-    End Enum
-
-    Public Enum Statuses
-        Pending
     End Enum
 
     Public Enum StatusTypeEnum
-        Normal
+        Normal = 0
         EffectedTransaction
         ReversedTransaction
-    End Enum
-
-    Public Enum StatusTypesEnum
-        Good
     End Enum
 
     Public Enum StopPayStatusEnum
@@ -4717,13 +4659,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionAuthoriseEnum
-        Authorised
-        NA
-        eUnAuthorized
+        Authorised = 1
+        NA = 99
         AllAuthorised
-        UnAuthorised
-        AuthorisedTransaction
-        UnAuthorisedTransaction
+        UnAuthorised = 0
     End Enum
 
     Public Enum TransactionCodeEnum
@@ -4923,14 +4862,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionStatusEnum
-        Cash
-        RejectTransaction
-        chTransactionReject
         Active
         Deleted
         Reversed
-        Varified
-        Delete
         Pass
         Rejected
         Cleared
@@ -5302,16 +5236,6 @@ Public Class EnumClass
         Holiday
         tsCashAuthorisation
         tsRestore
-    End Enum
-
-    Public Enum TransStatus
-        Reversed
-    End Enum
-
-    Public Enum TransStatusEnum
-        Authorised
-        eTrnStatus_Auth
-        UnAuthorisedStatus
     End Enum
 
     Public Enum TranStatusEnum
@@ -6637,7 +6561,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum eAuthorised
-        Pending
         notAuthorised
         Authorised
         correction
@@ -6821,10 +6744,6 @@ Public Class EnumClass
         Clean
     End Enum
 
-    Public Enum eStatus
-        Closed
-    End Enum
-
     Public Enum eAccountInspectionType
         PendingForInspection
     End Enum
@@ -6885,10 +6804,6 @@ Public Class EnumClass
 
     Public Enum PostingModule
         OCC
-    End Enum
-
-    Public Enum eGeneralStatus
-        Closed
     End Enum
 
     Public Enum ACStatus

@@ -527,7 +527,7 @@ Public Class bBranchDayEnd
                 .AuthorisationNode = pTerminalId
                 ' Both legs are inserted already authorised, with the operator recorded as its own
                 ' supervisor and one terminal as both entry and authorisation node.
-                .Status = TransStatusEnum.Authorised
+                .Status = StatusTypeEnum.Normal
                 .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.OtherTransactions
                 .VoucherType = VoucherTypesEnum.CashVoucher
@@ -577,7 +577,7 @@ Public Class bBranchDayEnd
                 .Supervisor = pOpr
                 .EntryNode = pTerminalId
                 .AuthorisationNode = pTerminalId
-                .Status = TransStatusEnum.Authorised
+                .Status = StatusTypeEnum.Normal
                 .Authorised = AuthorisedEnum.Authorised
                 .TrnProcessType = TransProcessEnum.OtherTransactions
                 .VoucherType = VoucherTypesEnum.CashVoucher

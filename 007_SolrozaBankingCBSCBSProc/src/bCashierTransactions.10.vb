@@ -81,8 +81,8 @@ Partial Public Class bCashierTransactions
                 .dlyVoucherTakenFrom = MyDailyTrn.VoucherTakenFrom
                 .dlyOperator = mvarCashierID
                 ' The daily leg is posted as a cash transaction that is already authorised.
-                .dlyStatus = iCBSEnums.EnumClass.TransactionStatusEnum.Cash '' 0
-                .dlyAuthorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised '' 1
+                .dlyStatus = iCBSEnums.EnumClass.StatusTypeEnum.Normal '' 0
+                .dlyAuthorised = iCBSEnums.EnumClass.AuthorisedEnum.Authorised '' 1
                 .dlyTrnAmount = MyDailyTrn.Amount
                 .dlyCurrencyAmt = MyDailyTrn.Amount
                 .dlyCurrencyCode = mvarCurrencyCode
@@ -457,8 +457,8 @@ Partial Public Class bCashierTransactions
                 .dlyVoucherType = iCBSEnums.EnumClass.VoucherTypesEnum.Cashier
                 .dlyVoucherTakenFrom = iCBSEnums.EnumClass.ModuleTypesEnum.CASHIERMODULE
                 .dlyOperator = mvarCashierID
-                .dlyStatus = iCBSEnums.EnumClass.TransactionStatusEnum.Cash '' 0
-                .dlyAuthorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised '' 1
+                .dlyStatus = iCBSEnums.EnumClass.StatusTypeEnum.Normal '' 0
+                .dlyAuthorised = iCBSEnums.EnumClass.AuthorisedEnum.Authorised '' 1
                 .dlyTrnAmount = mvarAmount
                 .dlyCurrencyAmt = mvarAmount
                 .dlyCurrencyCode = mvarCurrencyCode
@@ -584,9 +584,9 @@ Partial Public Class bCashierTransactions
                 If (GetBankNature() = iCBSEnums.EnumClass.BankNature.AXIS_Bank) Then
                     'Update Cashier Only authorisation flag for Ack
                     If OptionForAutho = (iCBSEnums.EnumClass.TransactionPassRejectEnum.Reject) Then
-                        Me.Status = (Solroza.Banking.CBS.Enums.EnumClass.TransactionStatusEnum.RejectTransaction)
+                        Me.Status = (Solroza.Banking.CBS.Enums.EnumClass.TransactionStatusEnum.Rejected)
                     End If
-                    Me.Authorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised
+                    Me.Authorised = iCBSEnums.EnumClass.AuthorisedEnum.Authorised
                     If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Update, False) = False) Then
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0162")
                     End If
@@ -609,7 +609,7 @@ Partial Public Class bCashierTransactions
                     ' scroll id are authorised together instead of only this row.
                     objDCashierServer.UpdateAutoirseByScrollId(CType(Me.TrnDate, Date), Me.ScrollID, lngCashierAuto, iBranchId)
                 Else
-                    Me.Authorised = iCBSEnums.EnumClass.DailyDailyTransAuthorizationEnum.Authorised
+                    Me.Authorised = iCBSEnums.EnumClass.AuthorisedEnum.Authorised
                     If (Me.InsertUpdateRecord(iCBSEnums.EnumClass.DataUpdateEnum.Update, False) = False) Then
                         Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0162")
                     End If

@@ -283,7 +283,7 @@ Partial Public Class bCashierTransactions
             ' A reject is applied only when the record loads. If it does not load, the check
             ' below fails too and the function returns False.
             If pPassInd = TransactionPassRejectEnum.Reject AndAlso Me.GetRecord(pAutoNo, pTrnDate, pBranchId) Then
-                Me.Status = TransactionStatusEnum.chTransactionReject
+                Me.Status = TransactionStatusEnum.Rejected
                 blnReject = True
                 Return Me.InsertUpdateRecord(DataUpdateEnum.Update, False, 0)
             End If

@@ -266,7 +266,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 Authorised = AuthorisedEnum.Authorised
                 AuthorisationTime = Now()
             ElseIf blnReject = True And blnPass = False Then
-                Status = TransactionStatusEnum.Delete
+                Status = TransactionStatusEnum.Deleted
                 Authorised = AuthorisedEnum.Authorised
                 CorrectionTime = Now()
             End If

@@ -268,7 +268,7 @@ Partial Public Class bClearingTransactions
                                     .Supervisor = Me.OperatorID
                                     .OperatorID = Me.OperatorID
                                     .EntryNode = Me.EntryNode
-                                    .SystemGenerated = GeneralStatusEnum.Yes
+                                    .SystemGenerated = SystemGeneratedEnum.SystemGenerated
                                     .DenominationFlag = 1
                                     .ClearingDetails.ClearingType = intCnt
 
@@ -412,7 +412,7 @@ Partial Public Class bClearingTransactions
                         objDlyPost.TrnType = Me.TrnType
                         objDlyPost.VoucherType = Me.VoucherType
                         objDlyPost.VoucherTakenFrom = Me.VoucherTakenFrom
-                        objDlyPost.SystemGenerated = EnumClass.GeneralStatusEnum.No
+                        objDlyPost.SystemGenerated = EnumClass.SystemGeneratedEnum.NotGenerated
                         objDlyPost.ScrollID = Me.ScrollID
                         objDlyPost.EntryNode = Me.EntryNode
                         objDlyPost.Status = StatusEnum.Initialised

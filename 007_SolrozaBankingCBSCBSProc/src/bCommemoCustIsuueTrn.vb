@@ -360,11 +360,11 @@ Public Class bCommemoCustIsuueTrn
                 Return False
             End If
             ' Only sales not yet authorised may go on, so one sale cannot lower stock twice.
-            If Authorised = CShort(AuthStatusEnum.AS_Authorised) Then
+            If Authorised = CShort(AuthorisedEnum.Authorised) Then
                 ErrorStr = "Record is already authorised"
                 Return False
             End If
-            Authorised = AuthStatusEnum.AS_Authorised
+            Authorised = AuthorisedEnum.Authorised
             SPR = pSpr
             AuthoNode = pAuthoNode
             ' The authorisation time comes from this machine's local clock.
@@ -392,14 +392,14 @@ Public Class bCommemoCustIsuueTrn
                 ErrorStr = "Record not found for authorisation"
                 Return False
             End If
-            If Authorised = CShort(AuthStatusEnum.AS_Authorised) Then
+            If Authorised = CShort(AuthorisedEnum.Authorised) Then
                 ErrorStr = "Record is already authorised"
                 Return False
             End If
             ' Authorised is set here as well, so the already-authorised check will refuse a
             ' later Pass or Reject. Status is what marks the sale as rejected.
-            Authorised = CShort(AuthStatusEnum.AS_Authorised)
-            Status = CShort(AuthStatusEnum.AS_Rejected)
+            Authorised = CShort(AuthorisedEnum.Authorised)
+            Status = CShort(AuthStatusEnum.Reject)
             SPR = pSpr
             AuthoNode = pAuthoNode
             AuthoTime = Now

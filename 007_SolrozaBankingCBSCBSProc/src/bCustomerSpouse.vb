@@ -341,7 +341,7 @@ ErrHandler:
                 End If
                 ' Pass and reject both mark the record supervisor-authorised and record the
                 ' supervisor. A reject also sets Status to 9.
-                Authorised = EnumClass.AuthorizationEnum.SupAuthorised
+                Authorised = EnumClass.AuthorisedEnum.Authorised
                 Supervisor = lgSpr
 
                 If intPassRej = EnumClass.TransactionPassRejectEnum.Reject Then

@@ -130,7 +130,7 @@ Partial Public Class bDailyTransactions
                                     Chr(28) & objRep.DueCharges & Chr(28) & _
                                     objRep.DuePenal & Chr(28) & objRep.DueInterest
                     .ScrollID = ScrollID
-                    .Status = EnumClass.TransStatus.Reversed
+                    .Status = EnumClass.TransactionStatusEnum.Reversed
                 End With
                 UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
@@ -174,7 +174,7 @@ Partial Public Class bDailyTransactions
                 ' posted.
                 If booRetVal = True Then
                     'Mark the loan detail table for the given rep no and date
-                    objRep.Status = EnumClass.TransStatus.Reversed
+                    objRep.Status = EnumClass.TransactionStatusEnum.Reversed
                     objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If
@@ -336,7 +336,7 @@ Partial Public Class bDailyTransactions
                                 objRep.DuePenal & Chr(28) & objRep.DueInterest
                 .ScrollID = ScrollID
 
-                .Status = EnumClass.TransStatus.Reversed
+                .Status = EnumClass.TransactionStatusEnum.Reversed
             End With
             UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
 
@@ -477,7 +477,7 @@ Partial Public Class bDailyTransactions
                                     crTrnAmt & Chr(28) & objRep.RecPrinciple & _
                                     Chr(28) & objRep.RecCharges & Chr(28) & _
                                     objRep.RecPenal & Chr(28) & objRep.RecInterest
-                    .Status = EnumClass.TransStatus.Reversed
+                    .Status = EnumClass.TransactionStatusEnum.Reversed
                     .ScrollID = ScrollID
                 End With
                 UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
@@ -505,7 +505,7 @@ Partial Public Class bDailyTransactions
                                         crTrnAmt & Chr(28) & objRep.RecPrinciple & _
                                         Chr(28) & objRep.RecCharges & Chr(28) & _
                                         objRep.RecPenal & Chr(28) & objRep.RecInterest
-                        .Status = EnumClass.TransStatus.Reversed
+                        .Status = EnumClass.TransactionStatusEnum.Reversed
                         .ScrollID = ScrollID
                     End With
                     UpdateSpecialTransaction(EnumClass.DataUpdateEnum.Insert)
@@ -516,7 +516,7 @@ Partial Public Class bDailyTransactions
 
                 'Mark the loan detail table
                 If (MarkLoanPrincipleReversal = True) Then
-                    objRep.Status = EnumClass.TransStatus.Reversed
+                    objRep.Status = EnumClass.TransactionStatusEnum.Reversed
                     objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
             End If  'If (objRep.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True) Then

@@ -247,7 +247,7 @@ CleanUp:
          If myAccount.GetRecord(AcNo, DepositNumber, 0, 0, True, True) Then
             With myAccount.DepositMaster
                If VoucherType = Enums.EnumClass.VoucherTypesEnum.RDOpening Then
-                  intPendingCount = objDaily.GetCountofRDRecords(BranchCode, AcNo, TrnAuto, Enums.EnumClass.AuthoriseStatusEnum.Pending)
+                  intPendingCount = objDaily.GetCountofRDRecords(BranchCode, AcNo, TrnAuto, Enums.EnumClass.AuthoriseStatusEnum.Unauthorised)
                   ' An RD opening cannot be undone while any pending or authorised RD records
                   ' exist against it. The status becomes 9 only when both counts are zero.
                   If intPendingCount > 0 Then

@@ -151,7 +151,7 @@ Partial Public Class bDailyTransactions
 
             ' Only unauthorized transactions of the scroll are fetched, so a batch that is already
             ' authorized yields no rows.
-            dtBalances = dclsDailyTrans.GetAutoNoListByScrollID(CDate(pTrnDate), pBranchId, pScrollID, EnumClass.TransactionAuthoriseEnum.eUnAuthorized, False)
+            dtBalances = dclsDailyTrans.GetAutoNoListByScrollID(CDate(pTrnDate), pBranchId, pScrollID, EnumClass.TransactionAuthoriseEnum.UnAuthorised, False)
 
             ' An empty batch returns False with message Trn0424 and marks nothing.
             If dtBalances.Rows.Count = 0 Then
@@ -256,7 +256,7 @@ Partial Public Class bDailyTransactions
             dclsDailyTrans = New dDailytransactions
 
             ' The same unauthorized-only fetch is used as in MarkDeletionTransferBatch.
-            dtBalances = dclsDailyTrans.GetAutoNoListByScrollID(CDate(pTrnDate), pBranchId, pScrollID, EnumClass.TransactionAuthoriseEnum.eUnAuthorized, False)
+            dtBalances = dclsDailyTrans.GetAutoNoListByScrollID(CDate(pTrnDate), pBranchId, pScrollID, EnumClass.TransactionAuthoriseEnum.UnAuthorised, False)
 
             ' An empty batch returns False. Unlike the other messages, Trn0426 replaces ErrorStr
             ' and gets no "|" separator.

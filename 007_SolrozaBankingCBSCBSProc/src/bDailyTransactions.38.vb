@@ -416,7 +416,7 @@ Partial Public Class bDailyTransactions
                 mvarScrollID = plgScrollID
                 mvarTDBatchNumber = pTDBatchNo
                 mvarSystemGenerated = 1
-                mvarStatus = Enums.EnumClass.TransStatusEnum.eTrnStatus_Auth
+                mvarStatus = Enums.EnumClass.StatusTypeEnum.Normal
                 mvarAuthorised = Enums.EnumClass.AuthorisedEnum.UnAuthorised
                 TrnProcessType = Enums.EnumClass.TransProcessEnum.eInsertTransaction
                 ' An already authorised original makes this voucher authorised as well and

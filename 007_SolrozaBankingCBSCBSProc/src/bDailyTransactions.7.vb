@@ -93,7 +93,7 @@ Partial Public Class bDailyTransactions
             If Not IsAccountBranchOffLine(mvarAcNo) Then retValue = False : Exit Function
 
             impData = New dDailytransactions
-            PendingOffLineAmount = impData.GetPendingOffLineTrnTotal(mvarBranchCode, mvarAcNo, AuthoriseStatusEnum.Pending_Auth)
+            PendingOffLineAmount = impData.GetPendingOffLineTrnTotal(mvarBranchCode, mvarAcNo, AuthoriseStatusEnum.Unauthorised)
 
             ' Present_Trn counts only pending-authorisation offline totals. Every other process
             ' type also adds the already authorised ones.

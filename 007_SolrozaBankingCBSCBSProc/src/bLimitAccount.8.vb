@@ -29,12 +29,12 @@ Partial Public Class bLimitAccount
                     ' loop ends.
                     For Each rRow In dtMaster.Rows
                         'Closing Limit
-                        rRow("Status") = eStatus.Closed
+                        rRow("Status") = StatusEnum.Closed
 
                         'Close SecurityData
                         SecurityDataDisplayList1 = GetSecurityDataDispList(pdblAcNo, Val(rRow("limitnumber") & ""))
 
-                        UpdateSecurityMaster1(gBranchCode(pdblAcNo), pdblAcNo, Val(rRow("limitnumber") & ""), eStatus.Closed)
+                        UpdateSecurityMaster1(gBranchCode(pdblAcNo), pdblAcNo, Val(rRow("limitnumber") & ""), StatusEnum.Closed)
                     Next rRow
                 End With
                 With dtMaster
@@ -494,7 +494,7 @@ Partial Public Class bLimitAccount
                     .Operator_Renamed = Me.Operator_Renamed
                     .EntryDate = mWorkingDate
                     .StatusInd = eAccountInspectionType.PendingForInspection
-                    .Authorised = eAuthorised.Pending
+                    .Authorised = AuthorisedEnum.UnAuthorised
                     ' The date is moved on before the insert, but NextDueDate already holds the
                     ' earlier value. For example, with the working date at day 0, a frequency of
                     ' 90 and year end at day 200, rows fall on days 90 and 180, and the loop stops

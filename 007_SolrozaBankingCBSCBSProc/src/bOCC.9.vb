@@ -49,7 +49,7 @@ Partial Public Class bocc
                             .Rows(0).Item("returned") = True
                             .Rows(0).Item("returnreason") = pReturnReason
                             .Rows(0).Item("ReturnDate") = IIf(IsDateNull(pReturnDate), System.DBNull.Value, pReturnDate)
-                            .Rows(0).Item("Status") = CommonStatusEnum.comReturned
+                            .Rows(0).Item("Status") = EnOCCStatus.Returned
                         Else
                             ' Copies recdate, so it must come after recdate is set. The realise
                             ' date then equals the receive working date.

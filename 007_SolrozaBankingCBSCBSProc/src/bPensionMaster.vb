@@ -938,7 +938,7 @@ Public Class bPensionMaster
                     dr("Authorised") = EnumClass.eAuthorised.Authorised
                     ' Only approval of a closing changes Status. Entry and correction approvals
                     ' leave it as stored.
-                    dr("Status") = EnumClass.eGeneralStatus.Closed
+                    dr("Status") = EnumClass.StatusEnum.Closed
                 End If
             End If
 
@@ -1004,7 +1004,7 @@ Public Class bPensionMaster
                 dr("EntryAuthoNode") = EntryAuthoNode
                 dr("EntryAuthoDate") = EntryAuthoDate
                 dr("Authorised") = EnumClass.eAuthorised.Authorised
-                dr("Status") = EnumClass.eGeneralStatus.Closed
+                dr("Status") = EnumClass.StatusEnum.Closed
 
             ElseIf iAuthorised = EnumClass.eAuthorised.correction Then 'CORRECTION
 

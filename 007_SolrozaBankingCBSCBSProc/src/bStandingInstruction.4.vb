@@ -481,7 +481,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 .TrnDate = FetchWorkingDate(BranchCode)
                                 .OperatorID = BatchSupervisor
                                 .Supervisor = BatchSupervisor
-                                .Authorised = AuthorizationEnum.eAuthorized
+                                .Authorised = AuthorisedEnum.Authorised
                                 .SystemGenerated = 1
                                 .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
                                 .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
@@ -507,7 +507,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                     .TrnDate = oTrans.TrnDate
                                     .OperatorID = oTrans.OperatorID
                                     .Supervisor = oTrans.Supervisor
-                                    .Authorised = AuthorizationEnum.eAuthorized
+                                    .Authorised = AuthorisedEnum.Authorised
                                     .SystemGenerated = 1
                                     .DenominationFlag = DenominationFlagEnum.eWithoutDenomination
                                     .TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
@@ -562,7 +562,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 obj4.VoucherTakenFrom = ModuleTypesEnum.eSICreationCharges
                                 obj4.OperatorID = BatchSupervisor
                                 obj4.Supervisor = BatchSupervisor
-                                obj4.Authorised = AuthorizationEnum.eAuthorized
+                                obj4.Authorised = AuthorisedEnum.Authorised
                                 obj4.SystemGenerated = 1
                                 'Assuming that all these will be done in Local Currency
                                 obj4.DenominationFlag = DenominationFlagEnum.eWithoutDenomination
@@ -602,7 +602,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
 
                 ' These are set before the modify save so that the saved row is marked passed
                 ' under the batch supervisor.
-                Authorised = AuthorizationEnum.eRecordPassed
+                Authorised = AuthorisedEnum.Authorised
                 Supervisor = BatchSupervisor
                 ' blnPass is True only during this save and is lowered straight after it.
                 blnPass = True

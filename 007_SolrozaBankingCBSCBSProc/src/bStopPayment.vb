@@ -731,7 +731,7 @@ Public Class bStopPayment
                 StoppayTime = Now
                 ' E-banking entries keep the Authorised value the caller set.
                 If EntryFromEBanking = False Then
-                    Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Unauthorised)
+                    Authorised = CShort(Enums.EnumClass.AuthorisedEnum.UnAuthorised)
                 End If
 
                 ' FillRs always writes into Rows(0). The added row is therefore the one filled
@@ -757,7 +757,7 @@ Public Class bStopPayment
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Update _
             And IsStopReversal = Enums.EnumClass.StopReversalEnum.StopPayment Then
                 If blnPass = True And blnReject = False Then
-                    Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Authorised)
+                    Authorised = CShort(Enums.EnumClass.AuthorisedEnum.Authorised)
                     FillRs()
                 End If
                 ' Rejecting a stop resets its leaves in the book to "0" and removes the stop
@@ -855,7 +855,7 @@ Public Class bStopPayment
                     ChequeNumber = lgOldChqno
                     Status = CShort(Enums.EnumClass.StopPayStatusEnum.Executed)
                     If EntryFromEBanking = False Then
-                        Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Unauthorised)
+                        Authorised = CShort(Enums.EnumClass.AuthorisedEnum.UnAuthorised)
                     End If
 
                     Pages = lgPages
@@ -914,7 +914,7 @@ Public Class bStopPayment
                         Next intCtr2
                         objBChequeBook.PaidInd = StrStr
                         InsertUpdateRecord = objBChequeBook.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
-                        Authorised = CShort(Enums.EnumClass.CBSAuthorisationEnum.Authorised)
+                        Authorised = CShort(Enums.EnumClass.AuthorisedEnum.Authorised)
                         FillRs()
                         InsertUpdateRecord = objDStopPayment.InsertUpdateRecord(rsMain)
                     End If
@@ -939,14 +939,14 @@ Public Class bStopPayment
 
                         rsMain.Rows(0)("PaidInd") = StrStr
                         'To delete reversal request record
-                        If objDStopPayment.DeleteReversalRecord(stopAcno, lgOldChqno, CShort(Enums.EnumClass.StopPayStatusEnum.Executed), CShort(Enums.EnumClass.CBSAuthorisationEnum.Unauthorised)) = True Then
+                        If objDStopPayment.DeleteReversalRecord(stopAcno, lgOldChqno, CShort(Enums.EnumClass.StopPayStatusEnum.Executed), CShort(Enums.EnumClass.AuthorisedEnum.UnAuthorised)) = True Then
                             InsertUpdateRecord = objDStopPayment.InsertUpdateRecord(rsMain)
                         End If
                     Else
                         ' Used when no stop record is found with flag 1. This path looks for an
                         ' unauthorised Executed record at exactly this cheque ("=").
                         numberOfRecords = 0
-                        rsMain = objDStopPayment.getRecordForAutho(stopAcno, CShort(Enums.EnumClass.StopPayStatusEnum.Executed), CShort(Enums.EnumClass.CBSAuthorisationEnum.Unauthorised), CInt(lgOldChqno), "=")
+                        rsMain = objDStopPayment.getRecordForAutho(stopAcno, CShort(Enums.EnumClass.StopPayStatusEnum.Executed), CShort(Enums.EnumClass.AuthorisedEnum.UnAuthorised), CInt(lgOldChqno), "=")
 
                         If rsMain.Rows.Count > 0 Then
                             StrStr = rsMain.Rows(0)("PaidInd").ToString()

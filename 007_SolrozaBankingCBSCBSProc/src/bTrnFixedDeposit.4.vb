@@ -30,12 +30,12 @@ Partial Public Class bTrnFixedDeposit
             If GetRecordByAuto(pnAuto, dnOption) Then
                 ' These fields are set before InsertUpdateRecord, which saves them. On reject, the
                 ' status is overwritten with 9 further down.
-                ExtensionAuthorised = AuthorisationStatusEnum.AuthorisationComplete
+                ExtensionAuthorised = AuthorisedEnum.Authorised
                 ExtensionSupervisor = pnSpr
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, _
-                                            pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
+                                            pnSpr, AuthorisedEnum.Authorised, AuthorisationNode, pnAuto, 0, Nothing)
 
                         '=== Update Details In Deposit
                         UpdateDetailsInDeposit()
@@ -60,7 +60,7 @@ Partial Public Class bTrnFixedDeposit
                     ' change-history argument slot than on pass.
                     ExtensionAuthorised = 9
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
-                        UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
+                        UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisedEnum.UnAuthorised, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectExtension = True
                     End If
                 End If
@@ -87,12 +87,12 @@ Partial Public Class bTrnFixedDeposit
             If GetRecordByAuto(pnAuto, dnOption) Then
                 ' An account number change uses Authorised and Supervisor, not the extension
                 ' fields, and queues no receipt.
-                Authorised = AuthorisationStatusEnum.AuthorisationComplete
+                Authorised = AuthorisedEnum.Authorised
                 Supervisor = pnSpr
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, _
-                                            pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
+                                            pnSpr, AuthorisedEnum.Authorised, AuthorisationNode, pnAuto, 0, Nothing)
 
                         '=== Update Details In Deposit
                         UpdateDetailsInDepositForAcNoChange()
@@ -103,7 +103,7 @@ Partial Public Class bTrnFixedDeposit
                     Authorised = 9
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, _
-                        AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
+                        AuthorisedEnum.UnAuthorised, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectAcNoChange = True
                     End If
                 End If
@@ -131,12 +131,12 @@ Partial Public Class bTrnFixedDeposit
             If GetRecordByAuto(pnAuto, dnOption) Then
                 ' A due date change is recorded in the extension fields, like an extension, but
                 ' queues receipt type 5 instead of 3.
-                ExtensionAuthorised = AuthorisationStatusEnum.AuthorisationComplete
+                ExtensionAuthorised = AuthorisedEnum.Authorised
                 ExtensionSupervisor = pnSpr
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
                         UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno,
-                                            pnSpr, AuthorisationStatusEnum.AuthorisationComplete, AuthorisationNode, pnAuto, 0, Nothing)
+                                            pnSpr, AuthorisedEnum.Authorised, AuthorisationNode, pnAuto, 0, Nothing)
 
                         '=== Update Details In Deposit
                         UpdateDetailsForDueDateChange()
@@ -154,7 +154,7 @@ Partial Public Class bTrnFixedDeposit
                 ElseIf pntPassReject = TransactionPassRejectEnum.Reject Then
                     ExtensionAuthorised = 9
                     If InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, TransactionPassRejectEnum.Pass) Then
-                        UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisationStatusEnum.AuthorisationRejected, AuthorisationNode, 0, pnAuto, Nothing)
+                        UpdateChangeHistory(BranchCode, "TRNFIXEDDEPOSIT", Acno, pnSpr, AuthorisedEnum.UnAuthorised, AuthorisationNode, 0, pnAuto, Nothing)
                         PassRejectDueDateChange = True
                     End If
                 End If

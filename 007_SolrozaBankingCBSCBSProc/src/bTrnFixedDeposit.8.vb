@@ -465,7 +465,7 @@ Bye:
 
                         If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                             PassRejectFDRateChange = True
-                            Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.AuthOptionsEnum.Passed, CShort(Me.AuthorisationNode), pnAuto)
+                            Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass, CShort(Me.AuthorisationNode), pnAuto)
                         End If
                         Me.DepositMaster.GiveRatePatternChangeEffect(Me.TrnDate, CShort(Me.Operator_Renamed), 1, Me.TrnDate, Me.TrnAmount, CSng(Me.InterestRate), CStr(Me.RatePattern))
                     Else
@@ -476,7 +476,7 @@ Bye:
                     Me.ConvAuthorised = 9
                     If Me.InsertUpdateRecord(Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Update, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Pass) Then
                         PassRejectFDRateChange = True
-                        Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.AuthOptionsEnum.Reject, CShort(Me.AuthorisationNode), pnAuto)
+                        Me.UpdateChangeHistory(Me.BranchCode, "TRNFIXEDDEPOSIT", Me.Acno, pnSpr, Solroza.Banking.CBS.Enums.EnumClass.TransactionPassRejectEnum.Reject, CShort(Me.AuthorisationNode), pnAuto)
                     End If
                 End If
             End If

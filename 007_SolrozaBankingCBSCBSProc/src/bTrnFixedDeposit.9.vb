@@ -299,7 +299,7 @@ Partial Public Class bTrnFixedDeposit
             Supervisor = pnSpr
             AuthorisationNode = pNodeID
             If pntPassReject = TransactionPassRejectEnum.Pass Then
-                Authorised = AuthorisationStatusEnum.AuthorisationComplete
+                Authorised = AuthorisedEnum.Authorised
             Else
                 Authorised = 9
             End If

@@ -106,7 +106,7 @@ Partial Public Class uCleringTransactions
                         objTo.SystemGenerated = SystemGeneratedEnum.NotGenerated
                         objTo.ScrollID = ScrollID
                         objTo.EntryNode = EntryNode
-                        objTo.Status = StatusTypesEnum.Good
+                        objTo.Status = StatusTypeEnum.Normal
                         objTo.Operator_Renamed = Operator_Renamed
                         objTo.Supervisor = Supervisor
 

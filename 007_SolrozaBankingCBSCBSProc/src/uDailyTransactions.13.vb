@@ -58,7 +58,7 @@ Partial Public Class uDailyTransactions
             If UpdateMode = DataUpdateEnum.Insert Then
                 If (TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
                 And _
-                    (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
+                    (mvarStatus = StatusTypeEnum.Normal) Then
                     If (mvarVoucherType = VoucherTypesEnum.RecoveryLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then
                         'and voucher is recover loan for direct transfer
                         If Not VoucherTakenFrom = ModuleTypesEnum.LoansAndAdvances And mvarBranchCode = mvarTransactionCode Then _
@@ -69,7 +69,7 @@ Partial Public Class uDailyTransactions
                         ' branch.
                         UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     End If
-                ElseIf (TrnProcessType = TransProcessEnum.TransInComplete) And (mvarStatus = TransStatusEnum.UnAuthorisedStatus) Then
+                ElseIf (TrnProcessType = TransProcessEnum.TransInComplete) And (mvarStatus = StatusTypeEnum.Normal) Then
                     If (mvarVoucherType = VoucherTypesEnum.RecoveryLoans Or mvarVoucherType = VoucherTypesEnum.RecoveryLoans) Then _
                     If VoucherTakenFrom <> ModuleTypesEnum.LoansAndAdvances Then UpdateAccounts = AddNewDeposit(False, False)
                 End If
@@ -131,11 +131,11 @@ Partial Public Class uDailyTransactions
             ' status leave balances unchanged.
             If (TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.TransThroughJournals) _
             And _
-                (mvarStatus = TransStatusEnum.UnAuthorisedStatus) _
+                (mvarStatus = StatusTypeEnum.Normal) _
             Then
                 UpdateAccountsInsertMode = UpdateAccountsInsertModeAuthorised()
             ElseIf (TrnProcessType = TransProcessEnum.TransInComplete) And _
-                    (mvarStatus = TransStatusEnum.UnAuthorisedStatus) _
+                    (mvarStatus = StatusTypeEnum.Normal) _
             Then
                 UpdateAccountsInsertMode = UpdateAccountsInsertModeUnAuthorised()
             End If
@@ -282,7 +282,7 @@ Partial Public Class uDailyTransactions
                         Case BaseTypeEnum.SecuredAdvances, BaseTypeEnum.StaffLoans, BaseTypeEnum.Deposit, BaseTypeEnum.LoansAndAdvances
                             ' Shadow figures are adjusted only for unauthorised, online updation.
                             ' Authorised vouchers already sit in the clear balance.
-                            If mvarStatus = TransStatusEnum.UnAuthorisedStatus And TrnProcessType = TransProcessEnum.TransUpdation _
+                            If mvarStatus = StatusTypeEnum.Normal And TrnProcessType = TransProcessEnum.TransUpdation _
                                 And mvarOffLineInd <> OffLineIndEnum.OffLine Then
 
                                 Select Case CrDr
@@ -519,7 +519,7 @@ Partial Public Class uDailyTransactions
 
                 'Call updatechequedetails in insert mode only for those occurences like loan disbursement or GL operation when their auth details are entered while entering transaction(unathorisation). In case of this unauth amt is flaged of amt flags.
                 If TrnProcessType = TransProcessEnum.TransInComplete And Not PostOffLine _
-                    AndAlso (Authorised = AuthorisedEnum.Authorised And Status = TransStatusEnum.UnAuthorisedStatus) Then
+                    AndAlso (Authorised = AuthorisedEnum.Authorised And Status = StatusTypeEnum.Normal) Then
                     UpdateChequeDetails(UpdateMode)
                 End If
 

@@ -202,7 +202,7 @@ Partial Public Class uDailyTransactions
                         ' the branch's current working date, not the parent's date.
                         Auto_Renamed = 0
                         Amount = rsSplitAmt(i)
-                        Authorised = AuthorisedStatusEnum.enuNoAuthorisation
+                        Authorised = AuthorisedEnum.UnAuthorised
                         Supervisor = 0
                         Particulars = "Split Against " & VB6.Format(pIBITDate, "DD/MMM/YYYY") & "/" & pNumber
                         IBIT.Status = StatusEnum.Closed

@@ -281,7 +281,7 @@ Partial Public Class uDailyTransactions
                     ' received principal, charges, penal and interest from the original row.
                     .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & crTrnAmt & Chr(28) & MyTrnLoanObj.RecPrinciple & Chr(28) & MyTrnLoanObj.RecCharges & Chr(28) & MyTrnLoanObj.RecPenal & Chr(28) & MyTrnLoanObj.RecInterest
                     .ScrollID = ScrollID
-                    .Status = TransactionStatusEnum.Varified
+                    .Status = TransactionStatusEnum.Reversed
                     UpdateSpecialTransaction(DataUpdateEnum.Insert)
                 End With
 
@@ -307,7 +307,7 @@ Partial Public Class uDailyTransactions
                     With MySplTrnObj
                         .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & crTrnAmt & Chr(28) & MyTrnLoanObj.RecPrinciple & Chr(28) & MyTrnLoanObj.RecCharges & Chr(28) & MyTrnLoanObj.RecPenal & Chr(28) & MyTrnLoanObj.RecInterest
                         .ScrollID = ScrollID
-                        .Status = TransactionStatusEnum.Varified
+                        .Status = TransactionStatusEnum.Reversed
                         UpdateSpecialTransaction(DataUpdateEnum.Insert)
                     End With
 
@@ -418,7 +418,7 @@ Partial Public Class uDailyTransactions
                     ' figures, not the received ones.
                     .Particulars = vrOrgTrnDate & Chr(28) & lgOrgRecNo & Chr(28) & Math.Abs(crTrnAmt) & Chr(28) & MyClnTrnLoanObj.DuePrinciple & Chr(28) & MyClnTrnLoanObj.DueCharges & Chr(28) & MyClnTrnLoanObj.DuePenal & Chr(28) & MyClnTrnLoanObj.DueInterest
                     .ScrollID = ScrollID
-                    .Status = TransactionStatusEnum.Varified
+                    .Status = TransactionStatusEnum.Reversed
                     UpdateSpecialTransaction(DataUpdateEnum.Insert)
                 End With
 

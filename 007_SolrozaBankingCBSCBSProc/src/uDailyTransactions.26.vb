@@ -56,7 +56,7 @@ Partial Public Class uDailyTransactions
                         If Accounts.GetRecord(drTrnDeletion("Acno"), Nothing, 0, 0, True, True) Then
                             With objTrnLoanDetails
                                 If .GetRecord(drTrnDeletion("TrnDate"), drTrnDeletion("Auto"), drTrnDeletion("BranchCode")) Then
-                                    .Status = TransactionStatusEnum.Delete
+                                    .Status = TransactionStatusEnum.Deleted
 
                                     With Accounts.LoanDetails
                                         If VoucherType = VoucherTypesEnum.CashOBLoanEntry Then
@@ -203,7 +203,7 @@ Partial Public Class uDailyTransactions
                 ' Auto_Renamed and BranchCode.
                 With objTrnLoanDetails
                     If .GetRecord(TrnDate, Auto_Renamed, BranchCode) Then
-                        .Status = TransactionStatusEnum.Delete
+                        .Status = TransactionStatusEnum.Deleted
 
                         With Accounts.LoanDetails
                             ' Same reversal as the cash loop above, applied to this one

@@ -253,11 +253,11 @@ Partial Public Class uDailyTransactions
                 ' Status is always Authorised. Only the authorisation flag and the process type
                 ' depend on pIsAuthorised.
                 mvarStatus = EnumClass.Status.Authorised
-                mvarAuthorised = EnumClass.SBAuthorisationStatus.Not_Authorised
+                mvarAuthorised = EnumClass.AuthorisedEnum.UnAuthorised
                 TrnProcessType = EnumClass.TransProcessEnum.TransactionUnderEntry
 
                 If pIsAuthorised Then
-                    mvarAuthorised = EnumClass.SBAuthorisationStatus.Authorised
+                    mvarAuthorised = EnumClass.AuthorisedEnum.Authorised
                     TrnProcessType = EnumClass.TransProcessEnum.Authorised_Transaction
                 End If
 

@@ -471,7 +471,7 @@ Partial Public Class uDailyTransactions
             ObjdDailyTransactions = New dDailytransactions
             ' Authorised pending offline postings are always counted. Uninitialised ones are also
             ' counted unless processing is by parameter.
-            PendingOffLineAmount = ObjdDailyTransactions.GetPendingOffLineTrnTotal(mvarBranchCode, mvarAcNo, AuthoriseStatusEnum.IsAuthorise)
+            PendingOffLineAmount = ObjdDailyTransactions.GetPendingOffLineTrnTotal(mvarBranchCode, mvarAcNo, AuthoriseStatusEnum.Authorised)
             If (TrnProcessType <> TransProcessEnum.byParameter) Then
                 PendingOffLineAmount = PendingOffLineAmount + ObjdDailyTransactions.GetPendingOffLineTrnTotal(mvarBranchCode, mvarAcNo, AuthoriseStatusEnum.NotInitialize)
             End If

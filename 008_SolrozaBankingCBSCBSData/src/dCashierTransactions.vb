@@ -215,7 +215,7 @@ Partial Public Class dCashierTransactions
         Try
             Return ExecParam("update " & TableName & " set Authorised = 1, Status=@Status where Auto=@Auto and TrnDate=@TrnDate and BranchCode=@BranchCode and Amount=@Amount and CashierID=@CashierID", _
                              New String() {"Status", "Auto", "TrnDate", "BranchCode", "Amount", "CashierID"}, _
-                             New Object() {CInt(TransactionStatusEnum.RejectTransaction), pAuto, pTrnDate, pBranchId, pAmount, pCashierID}) > 0
+                             New Object() {CInt(TransactionStatusEnum.Rejected), pAuto, pTrnDate, pBranchId, pAmount, pCashierID}) > 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateAutoirseForTellertoTellerTrfForReject", gModuleName)
         End Try

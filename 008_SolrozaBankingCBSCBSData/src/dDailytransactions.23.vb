@@ -195,9 +195,9 @@ Partial Public Class dDailytransactions
             "Where TDBatchNumber=" & intTDBatchNumber & " And VoucherType=" & vouchertype
             ' Any other value of tAuthoStat adds no Authorised filter, so rows of both states
             ' match.
-            If tAuthoStat = TransactionAuthoriseEnum.AuthorisedTransaction Then
+            If tAuthoStat = TransactionAuthoriseEnum.Authorised Then
                 strQuery = strQuery & " And Authorised=1"
-            ElseIf tAuthoStat = TransactionAuthoriseEnum.UnAuthorisedTransaction Then
+            ElseIf tAuthoStat = TransactionAuthoriseEnum.UnAuthorised Then
                 strQuery = strQuery & " And Authorised=0"
             End If
 

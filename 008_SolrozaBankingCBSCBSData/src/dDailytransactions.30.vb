@@ -288,7 +288,7 @@ Partial Class dDailytransactions
 
                 pobjDB.dlyChequeNo = 0
                 pobjDB.dlyDepositNumber = 0
-                pobjDB.dlyStatus = StatusEnum.Posted
+                pobjDB.dlyStatus = StatusTypeEnum.Normal
                 pobjDB.dlyAuthorised = BooleanEnum.YES
                 pobjDB.dlyFundsTrf = BooleanEnum.YES
                 pobjDB.dlyTrnProcessType = TransProcessEnum.MSS

@@ -333,7 +333,7 @@ skipHOAccounts:
                 pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                 pobjDB.dlyChequeNo = 0 'bug id 8615
                 pobjDB.dlyDepositNumber = 0
-                pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                 pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                 pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                 pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess
@@ -465,7 +465,7 @@ skipHOAccounts:
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                     pobjDB.dlyChequeNo = 0
                     pobjDB.dlyDepositNumber = 0
-                    pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                    pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                     pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess
@@ -491,7 +491,7 @@ skipHOAccounts:
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                     pobjDB.dlyChequeNo = 0
                     pobjDB.dlyDepositNumber = 0
-                    pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                    pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                     pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess
@@ -593,7 +593,7 @@ skipcontra1:
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                     pobjDB.dlyChequeNo = 0
                     pobjDB.dlyDepositNumber = 0
-                    pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                    pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                     pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess
@@ -759,7 +759,7 @@ skipcontra1:
                         pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                         pobjDB.dlyChequeNo = 0
                         pobjDB.dlyDepositNumber = 0
-                        pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                        pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                         pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess
@@ -788,7 +788,7 @@ skipcontra1:
                         pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
                         pobjDB.dlyChequeNo = 0
                         pobjDB.dlyDepositNumber = 0
-                        pobjDB.dlyStatus = EnumClass.Statuses.Pending
+                        pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                         pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyTrnProcessType = EnumClass.TransProcessEnum.TransactionsCreatedByBatchProcess

@@ -135,9 +135,9 @@ Partial Public Class dDailytransactions
             query = "Select Count(*)" & _
                     " From DailyTransactions" & _
                     " Where Acno=" & pAcno & " And " & GetIsNullForSQL() & "(Status,0)=0 And Auto<>" & pDontCompareAuto
-            If pAuthoType = AuthoriseStatusEnum.Whom Then
+            If pAuthoType = AuthoriseStatusEnum.Authorised Then
                 query = query + " And Authorised=1"
-            ElseIf pAuthoType = AuthoriseStatusEnum.ByWhom Then
+            ElseIf pAuthoType = AuthoriseStatusEnum.Unauthorised Then
                 query = query + " And Authorised=0"
             End If
             VDt = OpenDataTable(query, TableName, True)

@@ -49,7 +49,7 @@ Public Class dPensionMaster
     Public Function GetList(ByVal BranchCode As Integer) As DataTable
         Try
             Return OpenTable("SELECT Auto, PPONo, Name, CreditAcNo FROM PensionMaster WHERE BranchCode = {0} AND " & _
-                             GetIsNullForSQL() & "(Status,0) <> {1} ORDER BY PPONo", BranchCode, CInt(EnumClass.eGeneralStatus.Closed))
+                             GetIsNullForSQL() & "(Status,0) <> {1} ORDER BY PPONo", BranchCode, CInt(EnumClass.StatusEnum.Closed))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName)
         End Try
