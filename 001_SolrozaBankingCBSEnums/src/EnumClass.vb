@@ -97,7 +97,6 @@ Public Class EnumClass
         Expendeture
         Income
         InstrumentIssue
-        Loan
         ProvisionAC
         CITA
         DemandDraft
@@ -105,7 +104,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountNaturesEnum
-        Liability
         Asset
     End Enum
 
@@ -180,7 +178,6 @@ Public Class EnumClass
         WithdrawalsStopped
         OperationsStopped
         Frozen
-        Close
     End Enum
 
     Public Enum AccountStatusEnum
@@ -238,7 +235,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountTypeEnum
-        Loan
         TermLoan
         ODAccount
         byLoanNatureADPC
@@ -251,11 +247,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountTypesEnum
-        LoanAccount
         ToChkForNewCrline
-        LoansAndAdvances
-        DepositAccounts
-        RecurringDeposits
     End Enum
 
     Public Enum AccStatusEnum
@@ -674,7 +666,6 @@ Public Class EnumClass
         AXIS_Bank
         PublicSectorBank
         AndhraUttarPrdeshRURALBANK
-        Corporative
         Federation
         CreditSociety
         Treasury
@@ -693,8 +684,6 @@ Public Class EnumClass
         MICR
         FenranixBank
         BridafenBank
-        Urban
-        Cooperative
         NBFC
         Finacle
         GSCO
@@ -703,7 +692,6 @@ Public Class EnumClass
         BMCB
         NonProfit
         NAMASTE
-        UCB
         NUTFB
         CFA
         ZENTAVIA
@@ -715,10 +703,8 @@ Public Class EnumClass
         IIBF
         ProMutual
         VCBank
-        Cooperative_Bank
         Society
         InternetBanking
-        CoopBank
         MICRO_FINANCE_PLUS
         NomineesBank
         SYNOROBank
@@ -1043,7 +1029,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum BaseType
-        Loan
         GL
         Loans
         Passbook
@@ -1380,20 +1365,13 @@ Public Class EnumClass
         Normal_Branch
     End Enum
 
-    Public Enum BranchType
-        HeadOffice
-    End Enum
-
     Public Enum BranchTypeEnum
         HeadOffice
-        enmHO
         TempBranch
         RegionalOffice
         Service_Branch
-        HO
         BranchYN
         Agency
-        Bank
     End Enum
 
     Public Enum ButtonMode
@@ -4449,8 +4427,6 @@ Public Class EnumClass
         GlAdvancePL
         AbstractAnnuity
         PurwaAnnuity
-        SbPassBk
-        CaPassBk
         SpecialDeposit
         FixedDeposit
         LoanAgainstDeposit
@@ -6442,26 +6418,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum eAccountType
-        ACCOUNT_TYPE_CASHCREDIT
-        ACCOUNT_TYPE_LOANS
-        Cash
-        Deposit
-        DepositLoans
         DepositsScheme
-        FDAccounts
-        ID_CC_ACCOUNT
-        ID_LOAN_ACCOUNT
-        Loan
-        RecurringAccount
-        SBAccounts
-        Saving
-        TermDeposit
-        eCurrentAndSavings
-        eDeposits
-        eGLPL
-        eLoans
-        eLocker
-        ePayorder
     End Enum
 
     Public Enum eDepositOption
@@ -6666,11 +6623,6 @@ Public Class EnumClass
         NPAPrincipalProvision
     End Enum
 
-    Public Enum AccountType
-        AdvancesAc
-        LoanAccount
-    End Enum
-
     Public Enum EnumNPACode
         NPA1
         NPA2
@@ -6759,7 +6711,6 @@ Public Class EnumClass
         DailyDeposits
         Customer
         GLPL
-        Loan
     End Enum
 
     Public Enum TableNames

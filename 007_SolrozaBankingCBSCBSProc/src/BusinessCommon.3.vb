@@ -252,7 +252,7 @@ Partial Public Class BusinessCommon
 
             ' decDebitInterest and decPenalInterest are set only for Loan and ODAccount. For
             ' any other base type they keep the values the caller passed in.
-            If bytBaseType = EnumClass.AccountTypeEnum.Loan Then
+            If bytBaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
 
                 objLoanIntCal = New bLoanIntCal
 

@@ -612,7 +612,7 @@ Partial Public Class BusinessCommon
 
             'Apply interest for suspence account as loan a/c and save details in loandetails table
 
-            If objAcType.BaseType = EnumClass.AccountTypesEnum.LoanAccount Then
+            If objAcType.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                 objLoanDets = New bLoanDetails
                 Dim lnginterestReceivablerow As Decimal
                 If objLoanDets.GetRecord(objAccMaster.Acno) Then
@@ -713,7 +713,7 @@ Partial Public Class BusinessCommon
                     End If
 
                     'New rebate logic - start
-                    If GetBankNature() = 17 AndAlso objAcType.BaseType = EnumClass.AccountTypesEnum.LoanAccount Then
+                    If GetBankNature() = 17 AndAlso objAcType.BaseType = EnumClass.BaseTypeEnum.LoanAccounts Then
                         ' A rebate stored in the detail record is used as is. Without a record,
                         ' the rebate is computed from the amounts split above and the account's
                         ' remaining InterestInd7.

@@ -657,7 +657,7 @@ TerminateScript:
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0049") & "|"
                 IsValidAccount = False
             End If
-            If mvarProcessOver = 0 And mvarBaseType <> EnumClass.BaseType.Loan Then
+            If mvarProcessOver = 0 And mvarBaseType <> EnumClass.BaseType.Loans Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0050") & "|"
                 IsValidAccount = False
             End If

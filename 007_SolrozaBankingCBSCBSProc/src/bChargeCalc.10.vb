@@ -324,7 +324,7 @@ Partial Public Class bChargeCalc
                 .TrnType = pnTrnType
                 .BranchCode = pnBrCode
                 lAcType = .gBaseType(pnAcno)
-                If lAcType = eAccountType.Deposit Then
+                If lAcType = BaseTypeEnum.Deposit Then
                     .VoucherType = VoucherTypesEnum.IDBI_ReferenceCode
                 Else
                     .VoucherType = VoucherTypesEnum.JournalVoucher
@@ -409,8 +409,8 @@ Partial Public Class bChargeCalc
                         ' Only Loan, Cash and TermDeposit accounts can be flagged as short of
                         ' balance. Other types that fail validation are reported as a plain
                         ' failure.
-                        If ((.Accounts.BaseType = eAccountType.Loan) Or _
-                        (.Accounts.BaseType = eAccountType.Cash) Or (.Accounts.BaseType = eAccountType.TermDeposit)) _
+                        If ((.Accounts.BaseType = BaseTypeEnum.LoanAccounts) Or _
+                        (.Accounts.BaseType = BaseTypeEnum.Cash) Or (.Accounts.BaseType = BaseTypeEnum.Term_Deposits)) _
                         Then
                             If .IsValidForBalanceShort = False Then
                                 pRefIsBalShort = True

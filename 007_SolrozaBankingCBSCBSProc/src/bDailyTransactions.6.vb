@@ -296,7 +296,7 @@ Partial Public Class bDailyTransactions
             If Not IsNothing(MySplTrnObj) Then
                 ' The cheque check runs only for customer accounts flagged IsMOF, with a
                 ' cheque number, on natures above 3.
-                If (myAccount.IsMOF = 1 AndAlso MySplTrnObj.ChequeNo > 0 AndAlso CrDr > 3) And (myAccount.BaseType = SchemeBaseTypeEnum.SbPassBk Or myAccount.BaseType = SchemeBaseTypeEnum.CaPassBk) Then
+                If (myAccount.IsMOF = 1 AndAlso MySplTrnObj.ChequeNo > 0 AndAlso CrDr > 3) And (myAccount.BaseType = SchemeBaseTypeEnum.SbPassbook Or myAccount.BaseType = SchemeBaseTypeEnum.CaPassbook) Then
                     objTrans = New bTrnSpl
                     If Not objTrans.IsValidMOfCheque(MySplTrnObj.ChequeNo, TrnAuto, BranchCode) Then
                         blnValidAc = False

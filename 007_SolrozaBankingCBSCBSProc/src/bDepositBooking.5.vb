@@ -342,7 +342,7 @@ Partial Public Class bDepositBooking
             ' instructions and either the breakup type is IntOnDemandType or the bank nature is
             ' Corporative, Federation or CooperativeBank. Every other case takes the simple split
             ' in FillLoanInfo.
-            If (((mLoanRepayWithBreakup = LoanRepayBreakUpType.IntOnDemandType) OrElse (GetBankNature() = BankNature.Corporative) OrElse _
+            If (((mLoanRepayWithBreakup = LoanRepayBreakUpType.IntOnDemandType) OrElse (GetBankNature() = BankNature.CooperativeBank) OrElse _
             (GetBankNature() = BankNature.Federation) OrElse (GetBankNature() = BankNature.CooperativeBank)) _
             And (bytGenerateRecPayvch = YesNoEnum.Yes)) Then
                 ShowExtraLoanDtl(pobjAccounts, pAmount, pWorkingDate)

@@ -25,9 +25,9 @@ Partial Public Class bDepositBooking
         Dim decVoucherAmt As Decimal
         Try
             decVoucherAmt = pAmount
-            If pObjAccount.BaseType = eAccountType.ID_LOAN_ACCOUNT Then
+            If pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
-            ElseIf pObjAccount.BaseType = eAccountType.ID_CC_ACCOUNT Then
+            ElseIf pObjAccount.BaseType = BaseTypeEnum.CashCredit Then
             End If
             ' Arguments bind by position, so vsPenal3 receives the extra current interest
             ' allocation, vsInterest3 the current interest allocation and vsReceivableNPAInt the
@@ -81,9 +81,9 @@ Partial Public Class bDepositBooking
                 decAppChgs = Val(pObjAccount.AccountMaster.BCIssueCharges & "")
             End If
 
-            If pObjAccount.BaseType = eAccountType.ID_LOAN_ACCOUNT Then
+            If pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
                 decPrincipal = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
-            ElseIf pObjAccount.BaseType = eAccountType.ID_CC_ACCOUNT Then
+            ElseIf pObjAccount.BaseType = BaseTypeEnum.CashCredit Then
                 decPrincipal = pObjAccount.AccountMaster.ClearBalance
             End If
 
@@ -172,7 +172,7 @@ Partial Public Class bDepositBooking
             '-------------------------------------
             'Get calculated dues for extra current interest, current interest
             '-------------------------------------
-            If pObjAccount.AccountType.BaseType = eAccountType.ID_LOAN_ACCOUNT Then
+            If pObjAccount.AccountType.BaseType = BaseTypeEnum.LoanAccounts Then
                 ' Interest to date is calculated only if money remains after the earlier heads.
                 ' For loans it also needs IntOnEMIBasis to be 0, or IntOnEMIBasis to be 1 with an
                 ' EMI installment type.

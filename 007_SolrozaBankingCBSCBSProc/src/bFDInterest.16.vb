@@ -66,7 +66,7 @@ Partial Public Class bFDInterest
                 .dlyCrDr = TransactionNatureEnum.Credit
                 .dlyDepositNumber = objDeposit.DepositNumber
                 'incase of tds entry deposit number is 0 for TDS payable account
-                If pIsTDSEntry = 1 And Not (gBaseType(pAcNo) = eAccountType.eLoans) Then
+                If pIsTDSEntry = 1 And Not (gBaseType(pAcNo) = BaseTypeEnum.LoanAccounts) Then
                     .dlyDepositNumber = 0
                     .dlyTrnType = DailyTrnTypeEnum.RefTDS
                 ElseIf IncomeAcNo <> RecoverCustA Then
@@ -157,7 +157,7 @@ Partial Public Class bFDInterest
                 If pIsTDSEntry = 1 Then
                     ' The tax debit to the payable account is skipped when bank nature is 11 and
                     ' the account is not a loan. The result of this insert is not checked.
-                    If Not (GetBankNature() = 11 And Not (gBaseType(pAcNo) = eAccountType.eLoans)) Then
+                    If Not (GetBankNature() = 11 And Not (gBaseType(pAcNo) = BaseTypeEnum.LoanAccounts)) Then
                         If Not IncomeAcNo = RecoverCustA Then
                             .dlyCrDr = TransactionNatureEnum.Debit
                             .dlyDepositNumber = 0
@@ -322,7 +322,7 @@ Partial Public Class bFDInterest
                                 Continue For
                             End If
                             If CustABase_Type = AccountStatusEnum.AccountClosed Then Continue For
-                            If CustA_Nature = eAccountType.eLoans AndAlso vstrTranMode = 9 Then
+                            If CustA_Nature = BaseTypeEnum.LoanAccounts AndAlso vstrTranMode = 9 Then
                                 Continue For
                             End If
                             'Here Adding Interest Amount which will be deducted for next try on it...
@@ -375,7 +375,7 @@ Partial Public Class bFDInterest
                             ' orders, and loans titled "R" are credited through bDailyTransactions
                             ' with remittance details. All other accounts get a direct ledger
                             ' credit.
-                            If CustA_Nature = eAccountType.eCurrentAndSavings AndAlso (BaseType = BaseTypeEnum.Deposit Or BaseType = BaseTypeEnum.INVENTORY) Then
+                            If CustA_Nature = BaseTypeEnum.Saving_Bank_Current AndAlso (BaseType = BaseTypeEnum.Deposit Or BaseType = BaseTypeEnum.INVENTORY) Then
                                 vIsRemitRtnNode = True
                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                 If BaseType = BaseTypeEnum.Deposit Then
@@ -400,11 +400,11 @@ Partial Public Class bFDInterest
                                 .RemitDetails.AuthoriseSign2 = Operator_Renamed
                                 .RemitDetails.Commission = 0
                             End If
-                            If CustA_Nature = eAccountType.ePayorder Then
+                            If CustA_Nature = AccountTypeEnum.PayOrderAc Then
                                 vIsRemitRtnNode = True
                                 .VoucherType = VoucherTypesEnum.PCWith2BrS
                             End If
-                            If (CustA_Nature = eAccountType.eLoans) AndAlso mAccountTitle.ToUpper = "R" Then
+                            If (CustA_Nature = BaseTypeEnum.LoanAccounts) AndAlso mAccountTitle.ToUpper = "R" Then
                                 vIsRemitRtnNode = True
                                 .VoucherType = VoucherTypesEnum.AnyReport
                                 .DepositNumber = 1

@@ -216,9 +216,9 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                             ' Loans and advances accounts whose GL is a liability get a bankers'
                             ' cheque; those whose GL is an asset get a demand draft with the
                             ' constituent bank code of that GL.
-                            If .Accounts.BaseType = AccountTypesEnum.LoansAndAdvances AndAlso (.Accounts.GLPL.AccountNature = AccountNaturesEnum.Liability Or .Accounts.GLPL.AccountNature = AccountNaturesEnum.Asset) Then
+                            If .Accounts.BaseType = BaseTypeEnum.LoansAndAdvances AndAlso (.Accounts.GLPL.AccountNature = AccountNatureEnum.Liability Or .Accounts.GLPL.AccountNature = AccountNaturesEnum.Asset) Then
                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
-                                If .Accounts.GLPL.AccountNature = AccountNaturesEnum.Liability Then
+                                If .Accounts.GLPL.AccountNature = AccountNatureEnum.Liability Then
                                     .VoucherType = VoucherTypesEnum.BankersCheque
                                     .RemitDetails.SUBTRCODE = "BC"
                                 Else
@@ -240,10 +240,10 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                                 .RemitDetails.AuthoriseSign2 = Operator_Renamed
                                 .RemitDetails.Commission = 0
                             End If
-                            If .Accounts.BaseType = AccountTypesEnum.DepositAccounts Then
+                            If .Accounts.BaseType = BaseTypeEnum.Deposit Then
                                 .VoucherType = VoucherTypesEnum.TDTransfer
                             End If
-                            If .Accounts.BaseType = AccountTypesEnum.RecurringDeposits And .Accounts.SchemeNature = "R" Then
+                            If .Accounts.BaseType = BaseTypeEnum.Recurring And .Accounts.SchemeNature = "R" Then
                                 .VoucherType = VoucherTypesEnum.RDAQMTI
                                 .DepositNumber = 1
                             End If

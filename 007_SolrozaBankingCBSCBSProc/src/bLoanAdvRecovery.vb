@@ -445,7 +445,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
                 ErrorStr &= objAcMaster.ErrorStr
                 Return False
             End If
-            If objAcMaster.BaseType <> BaseTypes.Loan Then
+            If objAcMaster.BaseType <> BaseTypes.Loans Then
                 ErrorStr &= "Given account is not of loan type"
                 Return False
             End If

@@ -610,7 +610,7 @@ Public Class bLotMaster
             If rsBrMaster.Rows.Count > 0 Then
                 intSrviceBrCityCode = rsBrMaster.Rows(0).Item("CityCode")
                 ' Appending "" turns a null BrType into "", so Val gives 0 instead of throwing.
-                If Val(rsBrMaster.Rows(0).Item("BrType") & "") = BranchTypeEnum.enmHO Then
+                If Val(rsBrMaster.Rows(0).Item("BrType") & "") = BranchTypeEnum.HeadOffice Then
                     blnIsHo = True
                 End If
             End If

@@ -93,7 +93,7 @@ Partial Public Class bNpaCal
 
                 If objNpaReasion.GetRecord(intDocumntRenualDate) And objIntIndicator.Reason1 = -1 Then
                     PrintLine(FreeFileNo, "Document Renual Date : " & rsMain.Rows(RowNo).Item("DocRenDate"))
-                    If (objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc) Or (objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.LoanAccount) Then
+                    If (objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance) Or (objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts) Then
                         If Not IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")) Then
                             ' DateDiff by month counts calendar-month boundaries crossed, not
                             ' whole months. 31 Jan to 1 Feb gives 1, while 1 Jan to 31 Jan gives
@@ -107,7 +107,7 @@ Partial Public Class bNpaCal
                         If MonthPassed <= 0 Then MonthPassed = 1
                         For i = 1 To MaxCode
                             If objNPAParameter.GetRecord(0, i) Then
-                                If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc Then
+                                If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance Then
                                     ' Code 1's amount provision rate becomes the advance's rate
                                     ' even when no range matches. This preset exists only in the
                                     ' document-renewal check.
@@ -158,7 +158,7 @@ Partial Public Class bNpaCal
                 End If
                 If objNpaReasion.GetRecord(intLimitRenewal) And objIntIndicator.Reason2 = -1 Then
                     PrintLine(FreeFileNo, "Limit Renual Date : " & rsMain.Rows(RowNo).Item("LimitRenDate") & "")
-                    If (objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc) Or (objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.LoanAccount) Then
+                    If (objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance) Or (objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts) Then
                         If Not IsDBNull(rsMain.Rows(RowNo).Item("LimitRenDate")) Then
                             MonthPassed = DateDiff(DateInterval.Month, CDate(rsMain.Rows(RowNo).Item("LimitRenDate")), WorkingDate)
                         Else
@@ -167,7 +167,7 @@ Partial Public Class bNpaCal
                         If MonthPassed <= 0 Then MonthPassed = 1
                         For i = 1 To MaxCode
                             If objNPAParameter.GetRecord(0, i) Then
-                                If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc Then
+                                If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance Then
                                     If MonthPassed >= objNPAParameter.StartRangeAdvavce And MonthPassed <= objNPAParameter.EndRangeAdvance Then
                                         PrintLine(FreeFileNo, "Limit Range From ", objNPAParameter.StartRangeAdvavce & " To ", objNPAParameter.EndRangeAdvance, " Code No ", i)
                                         If i > 1 Then blnLmtRenewalDate = True
@@ -187,7 +187,7 @@ Partial Public Class bNpaCal
                                 Else
                                     ' For loans, limit renewal is measured against the instalment
                                     ' ranges, not the interest ranges used for document renewal.
-                                    If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.LoanAccount Then
+                                    If rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                                         If MonthPassed >= objNPAParameter.StartRangeLoanInstallment And MonthPassed <= objNPAParameter.EndRangeLoanInstallment Then
                                             PrintLine(FreeFileNo, "Limit Range From ", objNPAParameter.StartRangeLoanInstallment & " To ", objNPAParameter.EndRangeLoanInstallment, " Code No ", i)
                                             If i > 1 Then blnLmtRenewalDate = True
@@ -211,7 +211,7 @@ Partial Public Class bNpaCal
                 End If
                 If objNpaReasion.GetRecord(intOverdueInstallment) And objIntIndicator.Reason3 = -1 Then
                     PrintLine(FreeFileNo, "Overdue Installment : ")
-                    If objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.LoanAccount Then
+                    If objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                         ' Defaults are written back into the row itself. MarkNPA receives this row
                         ' through drMain, so it sees 0, 0 and 30 rather than nulls.
                         If IsDBNull(rsMain.Rows(RowNo).Item("DueInstalment")) Then rsMain.Rows(RowNo).Item("DueInstalment") = 0
@@ -264,7 +264,7 @@ Partial Public Class bNpaCal
                     Else
                         MonthPassed = 1
                     End If
-                    If objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc Then
+                    If objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance Then
                         For i = 1 To MaxCode
                             If objNPAParameter.GetRecord(0, i) Then
                                 If MonthPassed >= objNPAParameter.StartRangeAdvavce And MonthPassed <= objNPAParameter.EndRangeAdvance Then
@@ -284,7 +284,7 @@ Partial Public Class bNpaCal
                             End If
                         Next i
                     End If
-                    If objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.LoanAccount Then
+                    If objNpaReasion.LoanApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.LoanAccounts Then
                         For i = 1 To MaxCode
                             If objNPAParameter.GetRecord(0, i) Then
                                 If MonthPassed >= objNPAParameter.StartRangeLoanInterest And MonthPassed <= objNPAParameter.EndRangeLoanInterest Then
@@ -308,7 +308,7 @@ Partial Public Class bNpaCal
 
                 If objNpaReasion.GetRecord(intExcessDrowingPower) And objIntIndicator.Reason5 = -1 Then
                     PrintLine(FreeFileNo, "Excess Drawing Power from last operation date : ")
-                    If objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.AccountType.AdvancesAc Then
+                    If objNpaReasion.AdvApply = 1 And rsMain.Rows(RowNo).Item("BaseType") = EnumClass.BaseTypeEnum.Advance Then
                         ' A missing last operation date is replaced by the opening date in the
                         ' row, so MarkNPA also sees the substituted value.
                         If IsDBNull(rsMain.Rows(RowNo).Item("LastOperationDate")) Then rsMain.Rows(RowNo).Item("LastOperationDate") = rsMain.Rows(RowNo).Item("OpeningDate")

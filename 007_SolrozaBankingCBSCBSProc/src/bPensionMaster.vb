@@ -845,7 +845,7 @@ Public Class bPensionMaster
                     If Not oAccount.BranchCode = BranchCode Then
                         ErrorStr = ErrorStr & "Account must be of " & CStr(BranchCode) & " branch|"
                     End If
-                    If Not oAccount.BaseType = EnumClass.eAccountType.Saving Then
+                    If Not oAccount.BaseType = EnumClass.BaseTypeEnum.SavingAccounts Then
                         ErrorStr = ErrorStr & "Account must be of saving type |"
                     End If
                 End If

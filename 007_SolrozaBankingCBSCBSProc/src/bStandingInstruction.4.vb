@@ -78,7 +78,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                 End If
                 If bResult Then
                     'Locker
-                    If SICreditAcc.BaseType = eAccountType.eLocker Then
+                    If SICreditAcc.BaseType = BaseTypeEnum.Locker Then
                         ' Only allotted or operative lockers can receive SI credits.
                         If SICreditAcc.LockerAccount.Status <> bLockerAccount.eLockerAcStatus.eAlloted And _
                             SICreditAcc.LockerAccount.Status <> bLockerAccount.eLockerAcStatus.eOperative Then
@@ -102,11 +102,11 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                             '3 = pay to third Party
                             '4 = Transfer to Standing Instruction
                             Case 1 'If "Constituent Ac" is selected
-                                If SICreditAcc.BaseType = eAccountType.eGLPL Then
+                                If SICreditAcc.BaseType = BaseTypeEnum.GLPL Then
                                     ' "An SI cannot be credited to a GL Account. Please Select another Credit To Account."
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1348") & "|"
                                     IsValid = False
-                                ElseIf SICreditAcc.BaseType = eAccountType.eDeposits Then
+                                ElseIf SICreditAcc.BaseType = BaseTypeEnum.Deposit Then
                                     If mvarDepositNumber = 0 Then IsValid = False : ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0180") & "|"
                                     'Please specify Deposit Number for the selected deposit account"
                                     If SICreditAcc.SchemeNature <> "R" Then
@@ -140,7 +140,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                 End If
 
                             Case 3 'If "Third Party A/c" is selected
-                                If SICreditAcc.BaseType = eAccountType.eGLPL Then
+                                If SICreditAcc.BaseType = BaseTypeEnum.GLPL Then
                                     If SICreditAcc.GLPL.AccountNature <> 5 Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1352") & "|"
                                         IsValid = False
@@ -151,7 +151,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                                     IsValid = False
                                 End If
                             Case 5
-                                If SICreditAcc.BaseType = eAccountType.eGLPL Then
+                                If SICreditAcc.BaseType = BaseTypeEnum.GLPL Then
                                     If SICreditAcc.GLPL.AccountNature <> 2 Then
                                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1353") & "|"
                                         IsValid = False
@@ -163,7 +163,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                             Case 2 'If "Hold For Clearance" is selected
 
                             Case 4 'Standing instruction 
-                                If SICreditAcc.BaseType <> eAccountType.eGLPL Then
+                                If SICreditAcc.BaseType <> BaseTypeEnum.GLPL Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1351") & "|"
                                     IsValid = False
                                 Else
@@ -220,7 +220,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1360") & "|"
                     Exit Function
                 Else
-                    If SIDebitAcc.BaseType = eAccountType.eLocker Then
+                    If SIDebitAcc.BaseType = BaseTypeEnum.Locker Then
                         IsValid = False
                         ErrorStr &= "SI Debit A/c can not be Locker Type. |"
                         Exit Function
@@ -233,13 +233,13 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                         ' The empty branches are deliberate passes. IXVIVEX and ELLELIA may debit
                         ' a deposit whose scheme nature is "D", and ELLELIA may also debit a GL
                         ' account. Every other GL or deposit debit is rejected.
-                        If (BankNature = BankNatureEnum.IXVIVEX Or BankNature = BankNatureEnum.ELLELIA) And SIDebitAcc.BaseType = eAccountType.eDeposits And SIDebitAcc.SchemeNature = "D" Then
+                        If (BankNature = BankNatureEnum.IXVIVEX Or BankNature = BankNatureEnum.ELLELIA) And SIDebitAcc.BaseType = BaseTypeEnum.Deposit And SIDebitAcc.SchemeNature = "D" Then
                             'Inward clearing
 
-                        ElseIf BankNature = BankNatureEnum.ELLELIA And SIDebitAcc.BaseType = eAccountType.eGLPL Then
+                        ElseIf BankNature = BankNatureEnum.ELLELIA And SIDebitAcc.BaseType = BaseTypeEnum.GLPL Then
                             'Self employed scheme: GL debit allowed
 
-                        ElseIf SIDebitAcc.BaseType = eAccountType.eGLPL Or SIDebitAcc.BaseType = eAccountType.eDeposits Then
+                        ElseIf SIDebitAcc.BaseType = BaseTypeEnum.GLPL Or SIDebitAcc.BaseType = BaseTypeEnum.Deposit Then
                             IsValid = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1362") & "|"
                             ' "SI Debit Account number cannot be of GLPL or of Deposit Type.
@@ -287,7 +287,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
                 ' SIDebitAcc is only created when a positive debit account number was given, so it
                 ' is tested for Nothing first. A ELLELIA GL debit needs neither an amount nor a
                 ' minimum balance.
-                If BankNature = BankNatureEnum.ELLELIA AndAlso SIDebitAcc IsNot Nothing AndAlso SIDebitAcc.BaseType = eAccountType.eGLPL Then
+                If BankNature = BankNatureEnum.ELLELIA AndAlso SIDebitAcc IsNot Nothing AndAlso SIDebitAcc.BaseType = BaseTypeEnum.GLPL Then
                     'IBR debit within the same bank
                 ElseIf mvarAmount = 0 And mvarMinBalance = 0 Then
                     IsValid = False

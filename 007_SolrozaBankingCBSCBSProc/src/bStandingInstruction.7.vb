@@ -231,9 +231,9 @@ Partial Public Class bStandingInstruction
 
             mAmount = pAmount
 
-            If pObjAccount.BaseType = eAccountType.ACCOUNT_TYPE_CASHCREDIT Then
+            If pObjAccount.BaseType = BaseTypeEnum.CashCredit Then
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
-            ElseIf pObjAccount.BaseType = eAccountType.ACCOUNT_TYPE_LOANS Then
+            ElseIf pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
             End If
             Call FillLoanRepaymentForBRISAREL(pObjAccount.AcNo, mAmount, pObjAccount, decDueExtraCurInt, decDueCurInt, decRecInsuChg, decRecOthCgs, decRecExtraInt, decRecInt, decRecExtraCurInt, decRecCurInt, decRecNPAInt, decRecPrincipal, "", pWorkingDate)
             ' Penal holds both current and overdue penal, and interest holds both current and
@@ -281,13 +281,13 @@ Partial Public Class bStandingInstruction
             ' nothing.
             If GetBankNature() = 17 Then decApprisalCharges = Val(pObjAccount.AccountMaster.BCIssueCharges & "")
             '------------------------Fill Loan Details
-            If pObjAccount.BaseType = eAccountType.ACCOUNT_TYPE_CASHCREDIT Then
+            If pObjAccount.BaseType = BaseTypeEnum.CashCredit Then
                 decDuePrcp = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
                 ' For Loan EMI other charges reporting
                 If UCase(ConfigurationManager.AppSettings("BankShortName") & "") = "MIDETIA" And pObjAccount.LoanDetails.DueCharges - (pObjAccount.LoanDetails.RecCharges + pObjAccount.AccountMaster.InsuranceChg) > 0 Then
                     decLoanOthChg = pObjAccount.LoanDetails.DueCharges - (pObjAccount.LoanDetails.RecCharges + pObjAccount.AccountMaster.InsuranceChg)
                 End If
-            ElseIf pObjAccount.BaseType = eAccountType.ACCOUNT_TYPE_LOANS Then
+            ElseIf pObjAccount.BaseType = BaseTypeEnum.LoanAccounts Then
                 decDuePrcp = pObjAccount.AccountMaster.ClearBalance
             End If
 
@@ -357,7 +357,7 @@ Partial Public Class bStandingInstruction
                 End If
             End If
 
-            If pObjAccount.AccountType.BaseType = eAccountType.ACCOUNT_TYPE_CASHCREDIT Then
+            If pObjAccount.AccountType.BaseType = BaseTypeEnum.CashCredit Then
                 ' VB And binds tighter than Or, so interest is applied when IntOnEMIBasis is 0, or
                 ' when it is 1 and InstallmentType is 1. And does not short-circuit, so every
                 ' operand is evaluated.

@@ -120,7 +120,7 @@ Partial Public Class uCleringTransactions
                                             Select Case .BaseType
                                                 Case EnumClass.BaseType.Deposit
                                                 Case EnumClass.BaseType.Bank
-                                                Case EnumClass.BaseType.Loan
+                                                Case EnumClass.BaseType.Loans
                                                     With .LoanDetails
                                                         'Updating for Recoveries
                                                         .RecPrinciple = .RecPrinciple + LoanRecPrinciple

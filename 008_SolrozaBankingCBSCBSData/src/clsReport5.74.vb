@@ -33,7 +33,7 @@ Partial Public Class clsReport5
         Try
             If rsRep.GetReport(13580, RptFileTypeEnum.TextFile, True) Then
                 Select Case baseType
-                    Case eAccountType.SBAccounts, eAccountType.FDAccounts, eAccountType.RecurringAccount
+                    Case BaseTypeEnum.SavingAccounts, BaseTypeEnum.FixedDeposit, BaseTypeEnum.Recurring
                         strSQL1 = " select a.branchcode,a.acno,a.name,'" & strIntApplyDate & "' intapplydate,0 depositnumber," & baseType & " baseType,"
                         If DBType = DataBaseTypeEnum.SqlServer Then
                             ' Balance on the date is the closing balance for that day. Failing
@@ -73,7 +73,7 @@ Partial Public Class clsReport5
                             strSQL1 = strSQL1 & " and a.currencycode = '" & Replace(currencyCode, "'", "''") & "'"
                         End If
                         strSQL = strSQL1
-                    Case eAccountType.DepositLoans
+                    Case BaseTypeEnum.DepositLoan
                         tblName = ""
                         tblTrnName = ""
                         ' Transactions for the current working date are read from

@@ -229,13 +229,13 @@ Partial Public Class dAccounts
                 SQL = "select * from (Select  A.Acno,A.Name " & _
                        "From Accounts A,GLPL G,RemitParameters R,RemitBrParameters RB " & _
                        "Where R.Type=" & RemitCodeEnum.JVCode & " And R.AccountCode=RB.AccountCode And RB.BranchCode=" & pBranchCode & " " & _
-                       "And RB.Type=" & RemitCodeEnum.JVCode & " And A.Acno=G.Acno And G.AccountNature=" & AccountNatureEnum.Loan & " " & _
+                       "And RB.Type=" & RemitCodeEnum.JVCode & " And A.Acno=G.Acno And G.AccountNature=" & AccountNatureEnum.LoanAccount & " " & _
                        "Order By A.Acno ) where rownum<2"
             Else
                 SQL = "Select Top 1 A.Acno,A.Name " & _
                        "From Accounts A,GLPL G,RemitParameters R,RemitBrParameters RB " & _
                        "Where R.Type=" & RemitCodeEnum.JVCode & " And R.AccountCode=RB.AccountCode And RB.BranchCode=" & pBranchCode & " " & _
-                       "And RB.Type=" & RemitCodeEnum.JVCode & " And A.Acno=G.Acno And G.AccountNature=" & AccountNatureEnum.Loan & " " & _
+                       "And RB.Type=" & RemitCodeEnum.JVCode & " And A.Acno=G.Acno And G.AccountNature=" & AccountNatureEnum.LoanAccount & " " & _
                        "Order By A.Acno"
             End If
             dt = OpenDataTable(SQL, Me.TableName, True)

@@ -180,7 +180,7 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho > 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " DD-Cancellation Entries^" & AuthoIDEnum.DDCancel & "|"
 
             '''' Zero Balance Account Open
-            If mWorkingDate <> #12:00:00 AM# AndAlso getBankNature() <> BankNature.BMCB AndAlso getBankNature() <> BankNature.NonProfit AndAlso getBankNature() <> BankNature.NAMASTE AndAlso getBankNature() <> BankNature.UCB Then
+            If mWorkingDate <> #12:00:00 AM# AndAlso getBankNature() <> BankNature.BMCB AndAlso getBankNature() <> BankNature.NonProfit AndAlso getBankNature() <> BankNature.NAMASTE AndAlso getBankNature() <> BankNature.UrbanCooperative Then
                 ' These three counts run only for NUTFB and only when a working date was passed.
                 ' An omitted mWorkingDate defaults to Nothing, which for Date equals #12:00:00
                 ' AM#, so the whole block is skipped.

@@ -1213,7 +1213,7 @@ Public Class dBranchMaster
         Dim objbranch As Object
         Try
             ' Returns 0 when no branch has the HeadOffice type.
-            objbranch = ExecuteScalar("select code from branchmaster where brtype=" & Enums.EnumClass.BranchType.HeadOffice, True)
+            objbranch = ExecuteScalar("select code from branchmaster where brtype=" & Enums.EnumClass.BranchTypeEnum.HeadOffice, True)
             If IsNothing(objbranch) Then
                 getHeadOfficeBranch = 0
             Else

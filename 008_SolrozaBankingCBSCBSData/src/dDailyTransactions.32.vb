@@ -376,7 +376,7 @@ Partial Public Class dDailytransactions
                 ' use.
                 dbBr = New dBranchHOAccounts
                 blnHOAcnoFlag = dbBr.IsAcnoOfHObranch(pobjDB.Acno)
-                If dbBr.GetBranchType(pobjDB.BranchCode) = BranchTypeEnum.HO Then
+                If dbBr.GetBranchType(pobjDB.BranchCode) = BranchTypeEnum.HeadOffice Then
                     blnHOBranch = True
                 Else
                     blnHOBranch = False

@@ -193,7 +193,7 @@ Partial Public Class dDailytransactions
             If IsdifferentBranch Then
                 lobjBranchHOAcc = New dBranchHOAccounts
                 bolIsOtherBranchHOAcc = lobjBranchHOAcc.IsAcnoOfHObranch(pobjDB.Acno)
-                blnIsHOBranch = IIf(lobjBranchHOAcc.GetBranchType(pobjDB.BranchCode) = EnumClass.BranchTypeEnum.Bank, True, False)
+                blnIsHOBranch = IIf(lobjBranchHOAcc.GetBranchType(pobjDB.BranchCode) = EnumClass.BranchTypeEnum.HeadOffice, True, False)
                 'Retrieving HO Account
                 lobjAccountBranchHOAcc = New dBranchHOAccounts
                 ' The lookup mode is 2 for InterBranchATMCardsTrn and 1 for every other module.
@@ -544,7 +544,7 @@ skipHOAccounts:
 
                     lobjBranchHOAcc = New dBranchHOAccounts
                     bolIsOtherBranchHOAcc = lobjBranchHOAcc.IsAcnoOfHObranch(pobjDB.ATMAccountNumber)
-                    blnIsHOBranch = IIf(lobjBranchHOAcc.GetBranchType(pobjDB.BranchCode) = EnumClass.BranchTypeEnum.Bank, True, False)
+                    blnIsHOBranch = IIf(lobjBranchHOAcc.GetBranchType(pobjDB.BranchCode) = EnumClass.BranchTypeEnum.HeadOffice, True, False)
                     'Retrieving HO Account
                     lobjAccountBranchHOAcc = New dBranchHOAccounts
                     If pobjDB.dlyVoucherTakenFrom = EnumClass.ModuleTypesEnum.InterBranchATMCardsTrn Then
