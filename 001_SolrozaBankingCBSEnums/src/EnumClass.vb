@@ -2061,7 +2061,6 @@ Public Class EnumClass
         Immediate
         ePass
         StandingInstruction
-        AddMode
         Complete
         LogChanges
         i
@@ -2205,12 +2204,8 @@ Public Class EnumClass
         Retired
         eExpired
         eChange
-        eIssue
-        eInvoke
         eSuspense
-        eRevoke
         Reject
-        Extend
         Issued
         Amended
         Extended
@@ -2576,10 +2571,6 @@ Public Class EnumClass
         Daily
         Weekly
         Fortnightly
-    End Enum
-
-    Public Enum EnumInterestIndicator
-        eCummulative
     End Enum
 
     Public Enum EnumJointProcess
@@ -2977,16 +2968,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum IBITOrgRespEnum
-        FundReceivedOrg
-        FundTransferredOrg
-        FundReceivedResp
-        FundTransferredResp
         IBTransCr
         IBTransDr
         iorIBITResp
         iorIBITOrg
-        Response_Cr_Local
-        Response_Dr_Local
         Respond_HO_Cr_Adjustment_Own_Book
         Issue_Dr_Local
         Issue_Cr_Local
@@ -3174,10 +3159,6 @@ Public Class EnumClass
         CanBook
         RetBook
         LC_Account_Open
-        LC_Amendment
-        LC_Cancellation
-        Open
-        Ammendment
         Payment
     End Enum
 
@@ -3232,7 +3213,6 @@ Public Class EnumClass
 
     Public Enum LoanInstallmentType
         NewBajaj
-        EMI
     End Enum
 
     Public Enum LoanInstallmentTypeEnum
@@ -3695,8 +3675,6 @@ Public Class EnumClass
         Monthly
         Quarterly
         HalfYearly
-        enMonthly
-        enQuarterly
         OCCOBCIntPrd_Monthly
         OCCOBCIntPrd_Daily
         OB_OneTime
@@ -3725,7 +3703,6 @@ Public Class EnumClass
 
     Public Enum OCCOBCReceiveOperations
         ReturnOperation
-        Realise
         OCCOBCReceiveAdd
         OCCOBCReceiveEdit
         OCCOBCReceiveAdviceClg
@@ -3739,7 +3716,6 @@ Public Class EnumClass
         DeleteBatch
         EN_BATCH_VIEW
         IBCClerance
-        OCCRECAdd
         ReceiveChqs_InterBr
         ChangeTran
         ReturnCCBC
@@ -3785,16 +3761,8 @@ Public Class EnumClass
     Public Enum PassingIndicatorEnum
         enmPassingSOD
         enmPassingSODIgnore
-        Complete
-        Over
-        CANotAllowed
-        AllowedContraUpto
-        CAAllowedUptoSFF
         WARNING
         PASSSUPERVISOR
-        UNPASS_TRANSECT
-        PASSCLG
-        WarningCLG
         PassingIndicatorAllowOnlyNonCashTransaction
         PassingIndicatorStopPayment
         PassingIndicatorTPAnyAmount
@@ -4444,21 +4412,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum SearchBasisEnum
-        sbByCode
-        sbByFullKey
-        sbByBasicKey
         FETCH_BY_COMMONCODE
         FETCH_BY_FULLKEY
         FETCH_BY_BASICKEY
         CodeNumber
-        CodeString
-        AccountNoString
-        AccountNoNumber
         CustomerNoNumber
         NONE
-        ON_CATEGORY
-        ON_CODE
-        ON_INTRATEMASTER
         MULTIPLE_CATEGORY
     End Enum
 
@@ -4654,7 +4613,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionCodesEnum
-        Cash
         CollectionTypeTrn
     End Enum
 
@@ -4978,16 +4936,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransLevelLimitList
-        CashCredit
-        ClearingCredit
-        TransferCredit
-        CashDebit
-        ClearingDebit
-        TransferDebit
-        ClearingAgainst
-        OverdraftTrans
-        CreditCashLimit
-        DebitCashLimit
         mCash
         cCash
         CreditCash
@@ -6367,10 +6315,6 @@ Public Class EnumClass
         None
     End Enum
 
-    Public Enum RemitTransType
-        Payment
-    End Enum
-
     Public Enum TDIntRepatMat
         heExternal
     End Enum
@@ -6638,12 +6582,6 @@ Public Class EnumClass
         ForDelete
     End Enum
 
-
-    Public Enum OCCOBCBaseType
-        OCCOBCBaseType_SightBills
-        OCCOBCBaseType_BillsForDiscount
-    End Enum
-
     Public Enum enOBCAccounts
         OBCAccountsBillPurchase
         OBCAccountsBillDiscount
@@ -6731,10 +6669,6 @@ Public Class EnumClass
 
     Public Enum EnumInstrumentType
         DailyTransactions
-    End Enum
-
-    Public Enum EnumDataUpdate
-        Insert_
     End Enum
 
     Public Enum EnumProcess
@@ -6986,7 +6920,7 @@ Public Class EnumClass
         Clearing_Branches
         HO_Clearing_Banks
         HoExtract
-        RptALMFdPeriodAmt
+        RptALMFdPeriodAmt = 10024
     End Enum
 
     Public Enum DataTransferFromClass

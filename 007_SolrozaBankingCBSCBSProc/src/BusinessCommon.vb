@@ -186,21 +186,21 @@ Partial Public Class BusinessCommon
                 passingLevelBiz = New bPassingLevel
                 If passingLevelBiz.GetRecord(userBiz.PassingLevel, BranchGrade, pCurrencyCode) Then
                     Select Case pCQT
-                        Case TransLevelLimitList.CashCredit
+                        Case TransLevelLimitList.CreditCash
                             retAmt = passingLevelBiz.CreditCash
-                        Case TransLevelLimitList.ClearingCredit
+                        Case TransLevelLimitList.CreditClearing
                             retAmt = passingLevelBiz.CreditClearing
-                        Case TransLevelLimitList.TransferCredit
+                        Case TransLevelLimitList.CreditTransfer
                             retAmt = passingLevelBiz.CreditTransfer
-                        Case TransLevelLimitList.CashDebit
+                        Case TransLevelLimitList.DebitCash
                             retAmt = passingLevelBiz.DebitCash
-                        Case TransLevelLimitList.ClearingDebit
+                        Case TransLevelLimitList.DebitClearing
                             retAmt = passingLevelBiz.DebitClearing
-                        Case TransLevelLimitList.TransferDebit
+                        Case TransLevelLimitList.DebitTransfer
                             retAmt = passingLevelBiz.DebitTransfer
-                        Case TransLevelLimitList.ClearingAgainst
+                        Case TransLevelLimitList.AgainstClearing
                             retAmt = passingLevelBiz.AgainstClearing
-                        Case TransLevelLimitList.OverdraftTrans
+                        Case TransLevelLimitList.OverDrawn
                             retAmt = passingLevelBiz.OverDrawn
                     End Select
                 End If

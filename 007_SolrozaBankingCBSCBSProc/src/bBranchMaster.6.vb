@@ -87,7 +87,7 @@ Partial Public Class bBranchMaster
                                 .CurrencyCode = CStr(drow("Currencycode"))
                                 .AcNo = ctParams.PayableAcno
                                 .CrDr = TransactionNatureEnum.Debit
-                                .TrnType = CShort(TransactionCodesEnum.Cash)
+                                .TrnType = CShort(TransactionCodeEnum.Cash)
                                 .Amount = CDec(drow("Amount"))
                                 .Particulars = "BCCTT Transfer to Nodal"
                                 .VoucherType = VoucherTypesEnum.BCCTT
@@ -141,7 +141,7 @@ Partial Public Class bBranchMaster
                                 .CurrencyCode = CStr(drow("Currencycode"))
                                 .AcNo = ctParams.GLAcno
                                 .CrDr = TransactionNatureEnum.Debit
-                                .TrnType = CShort(TransactionCodesEnum.Cash)
+                                .TrnType = CShort(TransactionCodeEnum.Cash)
                                 .Amount = CDec(drow("Amount"))
                                 .Particulars = "BCCTT Transfer to Nodal"
                                 .VoucherType = VoucherTypesEnum.BCCTT

@@ -993,8 +993,8 @@ Public Class bCashier
             udalb = New dPassingLevel
             ' The limits come from the user and from the level that the branch lookup above
             ' supplied.
-            Me.CreditCashLimit = udalb.GetUserslevelLimit(UserId, TLevel, TransLevelLimitList.CreditCashLimit)
-            Me.DebitCashLimit = udalb.GetUserslevelLimit(UserId, TLevel, TransLevelLimitList.DebitCashLimit)
+            Me.CreditCashLimit = udalb.GetUserslevelLimit(UserId, TLevel, TransLevelLimitList.CreditCash)
+            Me.DebitCashLimit = udalb.GetUserslevelLimit(UserId, TLevel, TransLevelLimitList.DebitCash)
 
 
             ' For these options the teller account must have a non-zero GL account, and its

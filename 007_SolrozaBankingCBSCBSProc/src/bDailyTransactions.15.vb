@@ -559,7 +559,7 @@ ExitFunction:
             lResult = True
             If mvarVoucherType = VoucherTypesEnum.trnfundtransferred Then
                 With IBIT
-                    lResult = .GetRecordByAutoNo(IIf(CrDr < TransactionNatureEnum.Withdrawal, IBITOrgRespEnum.FundReceivedOrg, IBITOrgRespEnum.FundTransferredOrg), BranchCode, TrnDate, TrnAuto)
+                    lResult = .GetRecordByAutoNo(IIf(CrDr < TransactionNatureEnum.Withdrawal, IBITOrgRespEnum.IBITOrgCreditor, IBITOrgRespEnum.IBITOrgDebtor), BranchCode, TrnDate, TrnAuto)
                     ' Only for funds transferred is the reference branch name set after a
                     ' successful load. The other two branches set it from IBIT.BranchCode whatever
                     ' the load returned.
@@ -567,7 +567,7 @@ ExitFunction:
                 End With
             ElseIf mvarVoucherType = VoucherTypesEnum.trnfundreceived Then
                 With IBIT
-                    lResult = .GetRecordByAutoNo(IIf(CrDr < TransactionNatureEnum.Withdrawal, IBITOrgRespEnum.FundReceivedResp, IBITOrgRespEnum.FundTransferredResp), BranchCode, TrnDate, TrnAuto)
+                    lResult = .GetRecordByAutoNo(IIf(CrDr < TransactionNatureEnum.Withdrawal, IBITOrgRespEnum.IBITRespCreditor, IBITOrgRespEnum.IBITRespDebtor), BranchCode, TrnDate, TrnAuto)
                     mvarRefBranchName = gBranchName(IBIT.BranchCode)
                 End With
             ElseIf mvarVoucherType = VoucherTypesEnum.trninternalvch Then

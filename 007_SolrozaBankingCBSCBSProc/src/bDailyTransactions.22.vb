@@ -113,7 +113,7 @@ Partial Public Class bDailyTransactions
                 ' refused. The principal part is used when it is non-zero, otherwise the full
                 ' amount.
                 If myAccount.BaseType = BaseTypeEnum.Borrowers And (CrDr = TransactionNatureEnum.MiscCredits Or CrDr = TransactionNatureEnum.InterestCredited Or CrDr = TransactionNatureEnum.Receipt) Then
-                    If lPassingIndicator <> PassingIndicatorEnum.Complete Then
+                    If lPassingIndicator <> PassingIndicatorEnum.CHECK_CREDITLIMIT_CREDITABLEAMT Then
                         Return True
                     Else
                         Dim CrAmt As Decimal
@@ -146,7 +146,7 @@ Partial Public Class bDailyTransactions
                     ' balance available ****
                     If AvailableAmt >= .WithBalLimit Then
                         Return True
-                    ElseIf lPassingIndicator = PassingIndicatorEnum.Over Then
+                    ElseIf lPassingIndicator = PassingIndicatorEnum.WARNING Then
                         If AvailableAmt >= -0.001 Then
                             WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0306"), VB6.Format(.WithBalLimit, "#####0.00")) & "|"
                             Return False
@@ -238,7 +238,7 @@ Partial Public Class bDailyTransactions
                     'if funds are available
                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0314") & "|"
                     Return True
-                ElseIf lPassingIndicator = PassingIndicatorEnum.Complete Then
+                ElseIf lPassingIndicator = PassingIndicatorEnum.CHECK_CREDITLIMIT_CREDITABLEAMT Then
                     'debiting from face value account is  not allowed
                     Return False
                 End If
@@ -251,7 +251,7 @@ Partial Public Class bDailyTransactions
 
                 ' The debit is refused only when both the account indicator and the account-type
                 ' branch indicator forbid it. Either one alone does not.
-                If ((lPassingIndicator = PassingIndicatorEnum.CANotAllowed) AndAlso (BasePassingIndicator = PassingIndicatorEnum.CANotAllowed)) Then
+                If ((lPassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_DRAWINGPOWER) AndAlso (BasePassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_DRAWINGPOWER)) Then
                     Return False
                 End If
 
@@ -259,14 +259,14 @@ Partial Public Class bDailyTransactions
                 AgainstCollection = .PendingClg
 
                 ' AllowedContraUpto on either indicator lets pending clearing cover the shortfall.
-                If (BasePassingIndicator = PassingIndicatorEnum.AllowedContraUpto Or lPassingIndicator = PassingIndicatorEnum.AllowedContraUpto) And (AvailableAmt + .PendingClg >= 0) Then
+                If (BasePassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_PENDINGCLG Or lPassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_PENDINGCLG) And (AvailableAmt + .PendingClg >= 0) Then
                     WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0315") & "|"
                     Return True
                 End If
 
                 ' Only CAAllowedUptoSFF on either indicator goes past this point to the clearing
                 ' warnings and the discretion check.
-                If (BasePassingIndicator <> PassingIndicatorEnum.CAAllowedUptoSFF) And (lPassingIndicator <> PassingIndicatorEnum.CAAllowedUptoSFF) Then
+                If (BasePassingIndicator <> PassingIndicatorEnum.CHECK_CONTINUOSLY_PENDING_CLEARING) And (lPassingIndicator <> PassingIndicatorEnum.CHECK_CONTINUOSLY_PENDING_CLEARING) Then
                     Return False
                 End If
             End With

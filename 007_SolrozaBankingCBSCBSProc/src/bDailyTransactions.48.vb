@@ -270,7 +270,7 @@ Partial Public Class bDailyTransactions
                         Exit Function
                     End If
 
-                    If sPassingIndicator = PassingIndicatorEnum.UNPASS_TRANSECT AndAlso dWithdwalpassingIndicator = PassingIndicatorEnum.UNPASS_TRANSECT Then
+                    If sPassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_DRAWINGPOWER AndAlso dWithdwalpassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_DRAWINGPOWER Then
                         IsValidForBalanceShortForCharges = False
                         Exit Function
                     End If
@@ -279,7 +279,7 @@ Partial Public Class bDailyTransactions
 
                     ' Either indicator set to PASSCLG accepts the debit when pending clearing
                     ' covers the shortfall, e.g. -400 with 500 pending passes.
-                    If (dWithdwalpassingIndicator = PassingIndicatorEnum.PASSCLG Or sPassingIndicator = PassingIndicatorEnum.PASSCLG) And mCurrentBalance + .PendingClg >= 0 Then
+                    If (dWithdwalpassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_PENDINGCLG Or sPassingIndicator = PassingIndicatorEnum.CHECK_CLEARBALANCE_PENDINGCLG) And mCurrentBalance + .PendingClg >= 0 Then
 
                         WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0315") & "|"
                         'display message
@@ -291,7 +291,7 @@ Partial Public Class bDailyTransactions
 
                     ' Past this point one of the indicators is WarningCLG, so the short debit is
                     ' accepted with the pending clearing messages after the With block.
-                    If dWithdwalpassingIndicator <> PassingIndicatorEnum.WarningCLG And sPassingIndicator <> PassingIndicatorEnum.WarningCLG Then
+                    If dWithdwalpassingIndicator <> PassingIndicatorEnum.CHECK_CONTINUOSLY_PENDING_CLEARING And sPassingIndicator <> PassingIndicatorEnum.CHECK_CONTINUOSLY_PENDING_CLEARING Then
                         IsValidForBalanceShortForCharges = False
                         Exit Function
 

@@ -248,7 +248,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                         .ActiveIndicator = 0
                         ' A failed insert marks the result False, but the loop still goes on
                         ' with the remaining serials.
-                        If Not .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                        If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             GenerateNewSchd = False
                         End If
                     End With
@@ -611,7 +611,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
         Try
 
             If IsNothing(rsMain) Then rsMain = New DataTable
-            If UpdateMode = DataUpdateEnum.AddMode Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 ' Code 0 is expected to return no rows, only the table's columns, so the row
                 ' added next is Rows(0), the one FillRs fills.
                 Call GetRecord(0)

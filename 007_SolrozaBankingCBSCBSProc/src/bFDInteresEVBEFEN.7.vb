@@ -32,7 +32,7 @@ Partial Public Class bFDInteresEVBEFEN
             End If
 
             IsLastIntPay = False
-            If objDeposit.InterestIndicator = EnumInterestIndicator.eCummulative Then
+            If objDeposit.InterestIndicator = FDIntIndEnum.Cummulative Then
                 With objDeposit
                     If .InterestReference = EnumTDInterestReference.ePerTDPerIntDate Then
                         ' The two calls differ only in the days-in-month argument. The

@@ -160,7 +160,7 @@ Partial Public Class bGuaranteeIssue
                 ' usedlimit 70000 allows at most 30000. In other states PassIssue has already
                 ' added this guarantee to usedlimit, so it is only compared to the whole
                 ' limit.
-                If Status = eGuaranteeStatus.eIssue Then
+                If Status = eGuaranteeStatus.Issued Then
                     If Amount > (objGntLimit.Limit - objGntLimit.usedlimit) Then
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0725")
                         Return False
@@ -191,8 +191,8 @@ Partial Public Class bGuaranteeIssue
                 If Not IsDateNull(ExpiryDate) Then
                     ' Invoked, expired and suspense guarantees may have an expiry date already
                     ' past the branch working date.
-                    If Not (Status = eGuaranteeStatus.eInvoke Or Status = eGuaranteeStatus.eExpired Or Status = eGuaranteeStatus.eSuspense) Then
-                        If Status = eGuaranteeStatus.eIssue Then
+                    If Not (Status = eGuaranteeStatus.Invoked Or Status = eGuaranteeStatus.eExpired Or Status = eGuaranteeStatus.eSuspense) Then
+                        If Status = eGuaranteeStatus.Issued Then
                             ' A SkipBGIssueVouchers value of 1 also lifts the expiry date
                             ' check for issues. The same setting decides whether PassIssue
                             ' posts vouchers.
@@ -210,11 +210,11 @@ Skipvouchers:
 
                 ' The status-specific checks run last. Statuses not listed here keep Rst True
                 ' from the limit lookup.
-                If Status = eGuaranteeStatus.eIssue Then
+                If Status = eGuaranteeStatus.Issued Then
                     Rst = isValidForIssue()
-                ElseIf Status = eGuaranteeStatus.eInvoke Then
+                ElseIf Status = eGuaranteeStatus.Invoked Then
                     Rst = IsValidForInvoke()
-                ElseIf Status = eGuaranteeStatus.eRevoke Then
+                ElseIf Status = eGuaranteeStatus.Revoked Then
                     Rst = IsValidForRevoke()
                 End If
 
@@ -283,7 +283,7 @@ Skipvouchers:
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0397")
                     GoTo Exit_Function
                 Else
-                    If Status = eGuaranteeStatus.eIssue Then
+                    If Status = eGuaranteeStatus.Issued Then
                         If Not IsValid() Then GoTo Exit_Function
 
                         ' The limit is reloaded and usedlimit is raised by Amount before the
@@ -408,7 +408,7 @@ Exit_Function:
 
                 Supervisor = pSupervisor
 
-                If Status = eGuaranteeStatus.eIssue Then
+                If Status = eGuaranteeStatus.Issued Then
 
                     Status = eGuaranteeStatus.eSuspense
                     ' Authorised is set to 1 together with the suspense status so the rejected
@@ -533,7 +533,7 @@ Exit_Function:
         Try
             If GetRecord(pAcno, pGuaranteeNo, 0) Then
                 CancelSupervisor = pSupervisor
-                Status = eGuaranteeStatus.eIssue
+                Status = eGuaranteeStatus.Issued
                 CancelAuthorised = 1
                 InsertUpdateRecord(DataUpdateEnum.Update, True)
                 Return True
@@ -602,7 +602,7 @@ Exit_Function:
         Try
             If GetRecord(pAcno, pGuaranteeNo, 0) Then
                 RevokeSupervisor = pSupervisor
-                Status = eGuaranteeStatus.eIssue
+                Status = eGuaranteeStatus.Issued
                 RevokeAuthorised = 1
                 InsertUpdateRecord(DataUpdateEnum.Update, True)
                 Return True

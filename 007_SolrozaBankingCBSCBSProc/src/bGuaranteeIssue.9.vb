@@ -375,7 +375,7 @@ Partial Public Class bGuaranteeIssue
                         Status = .Status
                         ' ExtendAuthorised follows the restored status: 1 only when the snapshot
                         ' was itself an extension.
-                        If .Status = eGuaranteeStatus.Extend Then
+                        If .Status = eGuaranteeStatus.Extended Then
                             ExtendAuthorised = 1
                         Else
                             ExtendAuthorised = 0

@@ -205,7 +205,7 @@ Public Class bIntRatePickCategory
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickCategory
-            rstData = obj.GetCategoryForCode(pCode, SearchBasisEnum.sbByCode)
+            rstData = obj.GetCategoryForCode(pCode, SearchBasisEnum.FETCH_BY_COMMONCODE)
             GetCategoryForCode = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
@@ -224,7 +224,7 @@ Public Class bIntRatePickCategory
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickCategory
-            rstData = obj.GetCategoryForCode(pFullKey, SearchBasisEnum.sbByFullKey)
+            rstData = obj.GetCategoryForCode(pFullKey, SearchBasisEnum.FETCH_BY_FULLKEY)
             GetCategoryByFullKey = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
@@ -241,7 +241,7 @@ Public Class bIntRatePickCategory
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickCategory
-            rstData = obj.GetCategoryForCode(pBasicKey, SearchBasisEnum.sbByBasicKey)
+            rstData = obj.GetCategoryForCode(pBasicKey, SearchBasisEnum.FETCH_BY_BASICKEY)
             GetCategoryByBasicKey = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
@@ -259,7 +259,7 @@ Public Class bIntRatePickCategory
         Dim obj As dIntRatePickCategory
         Try
             obj = New dIntRatePickCategory
-            GetCategoryListForCode = obj.GetCategoryForCode(pCode, SearchBasisEnum.sbByCode)
+            GetCategoryListForCode = obj.GetCategoryForCode(pCode, SearchBasisEnum.FETCH_BY_COMMONCODE)
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
         Finally

@@ -157,7 +157,7 @@ Public Class bIntRatePickLmtSlab
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickLmtSlab
-            rstData = obj.GetLimitForCode(pSlabCode, SearchBasisEnum.sbByCode)
+            rstData = obj.GetLimitForCode(pSlabCode, SearchBasisEnum.FETCH_BY_COMMONCODE)
             GetLimitForSlab = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
@@ -173,7 +173,7 @@ Public Class bIntRatePickLmtSlab
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickLmtSlab
-            rstData = obj.GetLimitForCode(pFullKey, SearchBasisEnum.sbByFullKey)
+            rstData = obj.GetLimitForCode(pFullKey, SearchBasisEnum.FETCH_BY_FULLKEY)
             GetLimitByFullKey = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
@@ -189,7 +189,7 @@ Public Class bIntRatePickLmtSlab
         Dim rstData As DataTable
         Try
             obj = New dIntRatePickLmtSlab
-            rstData = obj.GetLimitForCode(pBasicKey, SearchBasisEnum.sbByBasicKey)
+            rstData = obj.GetLimitForCode(pBasicKey, SearchBasisEnum.FETCH_BY_BASICKEY)
             GetLimitByBasicKey = rstData
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)

@@ -68,7 +68,7 @@ Partial Public Class bLCMaster
                             Return False
                         End If
                     End If
-                ElseIf pModuleId = LC_Module_Type.LC_Amendment Then
+                ElseIf pModuleId = LC_Module_Type.Amendment Then
                     ' An amendment checks only the DAmount delta, and only when it is positive.
                     ' For example, DAmount 500 against a WithdrawableFund of 300 is rejected,
                     ' while zero or negative passes unchecked.
@@ -88,10 +88,10 @@ Partial Public Class bLCMaster
             ' leaves the record unapproved. Exit Function returns False.
             If Not VoucherPosting(pBranchId, pModuleId, aLCDataTable, True, pSupervisor, pAuthoNode, mErrorStr) Then Exit Function
             aDaLCMaster = New Solroza.Banking.CBS.CBSData.dLCMaster
-            If pModuleId = LC_Module_Type.LC_Cancellation Then
+            If pModuleId = LC_Module_Type.Cancellation Then
                 ' This loads the record into this object, so RemAmount is copied into RemAmountOrg
                 ' before PassRecord1 runs.
-                GetRecord(pLcNo, LC_Module_Type.LC_Cancellation, False)
+                GetRecord(pLcNo, LC_Module_Type.Cancellation, False)
                 RemAmountOrg = RemAmount
             End If
             If Not aDaLCMaster.PassRecord1(pBranchId, pLcNo, pModuleId, pSupervisor, pAuthoDate, pAuthoNode, aLCDataTable) Then Exit Function
@@ -101,7 +101,7 @@ Partial Public Class bLCMaster
             If IIf(Not IsNumeric(aLCDataTable.Rows(0).Item("LimitType")), 0, aLCDataTable.Rows(0).Item("LimitType")) = 3 Then
                 aBACcountfreeze = New bAccountFreez
                 With aBACcountfreeze
-                    If pModuleId <> LC_Module_Type.LC_Cancellation Then
+                    If pModuleId <> LC_Module_Type.Cancellation Then
                         ' This branch uses this object's ModuleId, not pModuleId.
                         If ModuleId = 0 Then
                             .AcNo = aLCDataTable.Rows(0).Item("AcNo")

@@ -26,9 +26,9 @@ Partial Public Class bLCMaster
             Select Case pModuleId
                 Case LC_Module_Type.LC_Account_Open
                     mAmount = IIf(IsNumeric(drLC("Amount")), drLC("Amount"), 0)
-                Case LC_Module_Type.LC_Amendment
+                Case LC_Module_Type.Amendment
                     mAmount = IIf(IsNumeric(drLC("DAmount")), drLC("DAmount"), 0)
-                Case LC_Module_Type.LC_Cancellation
+                Case LC_Module_Type.Cancellation
                     mAmount = -IIf(IsNumeric(drLC("RemAmount")), drLC("RemAmount"), 0)
                 Case Else
                     Return True

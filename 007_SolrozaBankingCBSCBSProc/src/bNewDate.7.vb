@@ -258,7 +258,7 @@ Partial Public Class bNewDate
             .ReprintFromModule = EnumClass.EnumInstrumentType.DailyTransactions
             .ReprintCode = EnumClass.EnumInstrumentType.DailyTransactions
             .TransactionCode = pBranchcode
-            AddFDInPrintQ = .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_)
+            AddFDInPrintQ = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
         End With
         objFDReprint = Nothing
 
@@ -371,7 +371,7 @@ ERR_PROC:
 
             .IsNewAcOpenedAuthorisedDirectly = True
 
-            If .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_) Then
+            If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
                 GetNPAInterestCrAc = NpaIntCrAcno
             End If
         End With
@@ -529,7 +529,7 @@ ERR_PROC:
                     .OprRunDate = mvarEntryTime
                     .OprUserId = mvarOperator
 
-                    .InsertUpdateRecord(EnumClass.EnumDataUpdate.Insert_)
+                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             Next
 

@@ -1008,7 +1008,7 @@ ExitSub:
 
         Try
             UpdateIntApplDtAmt = True
-            If drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.enMonthly Then
+            If drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.Monthly Then
                 drOCC("AppliedInterest").Value = IIf(IsDBNull(drOCC("AppliedInterest").Value), 0, drOCC("AppliedInterest").Value) + pIntAmt
                 drOCC("LastIntApplFromDate").Value = drOCC("LastIntApplDate").Value
                 drOCC("NoOfDays").Value = vValidDays
@@ -1024,7 +1024,7 @@ ExitSub:
                     drOCC("NextIntAppldate").Value = drOCC("OrgDueDate").Value
                 End If
 
-            ElseIf drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.enQuarterly Then
+            ElseIf drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.Quarterly Then
                 drOCC("AppliedInterest").Value = pIntAmt
                 drOCC("LastIntApplDate").Value = pIntApplDt
                 If pIntApplDt = drOCC("OrgDueDate").Value Then ' Fixing datewise Monthly Int Posting cycle, based on OD/QD due date

@@ -17,7 +17,7 @@ Public Class bOCCOBCRealise
             With DAL
                 ' Set before GetRecord so the receive object loads and saves the batch as a
                 ' realisation.
-                .OperationType = EnumClass.OCCOBCReceiveOperations.Realise
+                .OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveRealise
                 If .GetRecord(pBranchCode, pBatchNo, True, False) Then
                     If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
                     Else

@@ -612,7 +612,7 @@ Public Class bTrnNormalAscii
                                 'Validate before save
                                 If .IsValid Then
                                     'Insert the ATM Out Cheque Transaction
-                                    lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                                    lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                     'Modify the Scroll ID for the ATM Out Cheque Transaction
                                     If lblnIsupdate Then
                                         ' lgScrollId is taken from the last successful posting in
@@ -713,7 +713,7 @@ Public Class bTrnNormalAscii
                                 'Validate before save
                                 If .IsValid Then
 
-                                    lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                                    lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                     ' For bank nature 10 a CFA entry is written instead of the
                                     ' advance interest vouchers. In that case the loan and advance
@@ -827,7 +827,7 @@ Public Class bTrnNormalAscii
                             'Validate before save
                             If .IsValid Then
 
-                                lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.AddMode)
+                                lblnIsupdate = .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                                 RaiseEvent NotifyUser(String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0067"), .AcNo, .TrnAuto))
                                 ' TrnAuto is cleared only when the posting was validated.
@@ -1009,7 +1009,7 @@ Public Class bTrnNormalAscii
                 .DailyAuto = objDailyTrn.TrnAuto
                 .TDBatchNumber = objDailyTrn.TDBatchNumber
                 .LetterDate = System.DBNull.Value
-                If .InsertUpdateRecord(DataUpdateEnum.AddMode) Then
+                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     CreateCFATransaction = True
                 Else
                     CreateCFATransaction = False

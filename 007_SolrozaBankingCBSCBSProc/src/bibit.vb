@@ -674,8 +674,8 @@ Public Class bibit
             ' other type through the plain record query. The two data calls take year and code in
             ' opposite orders: branch, year, code, number here, against branch, code, year, number
             ' above.
-            If (vIBITType <> Enums.EnumClass.IBITOrgRespEnum.Response_Cr_Local) And _
-                (vIBITType <> Enums.EnumClass.IBITOrgRespEnum.Response_Dr_Local) And _
+            If (vIBITType <> Enums.EnumClass.IBITOrgRespEnum.IBITRespCreditor) And _
+                (vIBITType <> Enums.EnumClass.IBITOrgRespEnum.IBITRespDebtor) And _
                 (vIBITType <> Enums.EnumClass.IBITOrgRespEnum.Respond_HO_Cr_Adjustment_Own_Book) Then
                 rsMain = mds.GetRecord(iBranchCode, iCode, iYear, iNumber, Nothing)
                 'be careful here for Year in GetRecord  pls check Procedure

@@ -430,10 +430,10 @@ Partial Public Class bobc
             ' for discount post discount entries against discountamount. The limit is updated only
             ' when the entries succeed.
             If OperationType = EnOBCOperationType.EnOBCOperationtype_Finacing Then
-                If BaseType = OCCOBCBaseType.OCCOBCBaseType_SightBills Then
+                If BaseType = EnOCCOBCBaseType.BP Then
                     blnFlag = fAcEntriesOnBDAndBP(enOBCAccounts.OBCAccountsBillPurchase)
                     If blnFlag = True Then blnFlag = fUpdateBPBDLimit(purchaseamount, Acno, BaseType, False, 0)
-                ElseIf BaseType = OCCOBCBaseType.OCCOBCBaseType_BillsForDiscount Then
+                ElseIf BaseType = EnOCCOBCBaseType.BD Then
                     blnFlag = fAcEntriesOnBDAndBP(enOBCAccounts.OBCAccountsBillDiscount)
                     If blnFlag = True Then blnFlag = fUpdateBPBDLimit(discountamount, Acno, BaseType, False, 0)
                 End If

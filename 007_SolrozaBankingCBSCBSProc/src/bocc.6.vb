@@ -144,7 +144,7 @@ Partial Public Class bocc
                 .ClearingType = ClearingType
                 .ChequeDate = chqdddate
                 .ChequeNumber = chqddno
-                .OperationType = OCCOBCReceiveOperations.OCCRECAdd
+                .OperationType = OCCOBCReceiveOperations.OCCOBCReceiveAdd
                 If pAddToDatabase = True Then
                     If .IsValid Then
                         fCreateReceiveTransaction = .InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -134,7 +134,7 @@ Partial Public Class uCleringTransactions
                                                             ' EMI loans compare total dues with total
                                                             ' recoveries. Other instalment types compare
                                                             ' principal only.
-                                                            If .InstallmentType = EnumClass.LoanInstallmentType.EMI Then
+                                                            If .InstallmentType = EnumClass.LoanInstallmentTypeEnum.EMI Then
                                                                 debitAmount = .DuePrinciple + .DueInterest + .DueCharges + .DuePenal
                                                                 enrolAmount = .RecPrinciple + .RecInterest + .RecCharges + .RecPenal
                                                             Else

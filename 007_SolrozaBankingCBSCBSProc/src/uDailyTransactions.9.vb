@@ -117,7 +117,7 @@ Partial Public Class uDailyTransactions
                 End If
                 With RemitDetails
                     If objRemitTran.GetRecord(BranchCode, .InstrumentNumber, TrnDate, RemittanceParam.PayOrder, "", "") Then
-                        If objRemitTran.TrnType = RemitTransType.Payment Then
+                        If objRemitTran.TrnType = RemitTrnTypeEnum.PayOrderPayment Then
                             IsValidPayOrderPayment = False
                             ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0155") & "|"
                         Else

@@ -42,11 +42,11 @@ Public Class dIntRatePickCategory
             Dim sSql As String
             Dim FindCode As String
             sSql = dbHelper.GetSelectQuery(TableName) & " "
-            If pSearchBaisis = SearchBasisEnum.CodeString Then
+            If pSearchBaisis = SearchBasisEnum.FETCH_BY_COMMONCODE Then
                 sSql = sSql & " where UPPER(FKCode) = '" & pCode.ToUpper.Replace("'", "''") & "' "
-            ElseIf pSearchBaisis = SearchBasisEnum.AccountNoString Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_BASICKEY Then
                 sSql = sSql & " where UPPER(PKCategory) = '" & pCode.ToUpper.Replace("'", "''") & "' "
-            ElseIf pSearchBaisis = SearchBasisEnum.AccountNoNumber Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_FULLKEY Then
                 ' The category is the four characters starting at position 6 of the account number
                 ' string; "ABCDE1234XYZ" gives "1234". A string shorter than 6 characters gives an
                 ' empty key.

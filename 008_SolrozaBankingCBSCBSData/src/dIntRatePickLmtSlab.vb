@@ -40,11 +40,11 @@ Public Class dIntRatePickLmtSlab
             Dim sSql As String
             Dim FindCode As String
             sSql = dbHelper.GetSelectQuery(TableName) & " "
-            If pSearchBaisis = SearchBasisEnum.CodeString Then
+            If pSearchBaisis = SearchBasisEnum.FETCH_BY_COMMONCODE Then
                 sSql = sSql & " where UPPER(FKSlab) = '" & pCode.ToUpper.Replace("'", "''") & "' "
-            ElseIf pSearchBaisis = SearchBasisEnum.AccountNoString Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_BASICKEY Then
                 sSql = sSql & " where UPPER(PKLmtSlab) = '" & pCode.ToUpper.Replace("'", "''") & "' "
-            ElseIf pSearchBaisis = SearchBasisEnum.AccountNoNumber Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_FULLKEY Then
                 ' Only the 15th character of the account number string is the slab key. A string
                 ' shorter than 15 characters gives an empty key.
                 FindCode = Mid(pCode, 15, 1)

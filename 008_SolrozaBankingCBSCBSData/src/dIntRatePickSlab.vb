@@ -47,12 +47,12 @@ Public Class dIntRatePickSlab
         Dim sSql As String
         Try
             sSql = dbHelper.GetSelectQuery(TableName) & "  "
-            If pSearchBaisis = SearchBasisEnum.ON_CATEGORY Then
+            If pSearchBaisis = SearchBasisEnum.FETCH_BY_COMMONCODE Then
                 sSql = sSql & " where UPPER(FKCategory) = '" & Replace(pCode.ToUpper, "'", "''") & "' "
-            ElseIf pSearchBaisis = SearchBasisEnum.ON_CODE Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_BASICKEY Then
                 sSql = sSql & " where UPPER(PKSlab) = '" & Replace(pCode.ToUpper, "'", "''") & "' "
 
-            ElseIf pSearchBaisis = SearchBasisEnum.ON_INTRATEMASTER Then
+            ElseIf pSearchBaisis = SearchBasisEnum.FETCH_BY_FULLKEY Then
                 ' Characters 10 to 14 of pCode form the slab key, so a 14-character code yields
                 ' its last five characters.
                 Dim strPKSlab As String = Mid(pCode, 10, 5)

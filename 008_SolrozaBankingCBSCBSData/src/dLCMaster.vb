@@ -284,7 +284,7 @@ Public Class dLCMaster
                 dtOther = OpenDataTable(strSql, cn, trans, TableName)
                 ' Pending rows of other modules change the credit already authorised as ModuleId
                 ' 0, and that row is read in the same transaction.
-                If Not pModuleId = LC_Module_Type.Open Then
+                If Not pModuleId = LC_Module_Type.LC_Account_Open Then
                     strSql = "Select * from LCMaster " & _
                              " where LcNo = " & pLcNo & _
                              "  and " & GetIsNullForSQL() & _
@@ -297,7 +297,7 @@ Public Class dLCMaster
 
                     If Not dtOpen Is Nothing AndAlso dtOpen.Rows.Count > 0 Then
                         dtOpen.Rows(0).BeginEdit()
-                        If pModuleId = LC_Module_Type.Ammendment Then
+                        If pModuleId = LC_Module_Type.Amendment Then
                             dtOpen.Rows(0).Item("TenorType") = dtOther.Rows(0).Item("TenorType")
                             dtOpen.Rows(0).Item("TenorDays") = dtOther.Rows(0).Item("TenorDays")
                             dtOpen.Rows(0).Item("UsanceFrom") = dtOther.Rows(0).Item("UsanceFrom")
@@ -368,7 +368,7 @@ Public Class dLCMaster
                     ' A retired credit keeps nothing outstanding.
                     dtOther.Rows(0).Item("RemAmount") = 0
                 Else
-                    If pModuleId = LC_Module_Type.Open Then
+                    If pModuleId = LC_Module_Type.LC_Account_Open Then
                         ' An opening becomes fully available only once it is authorised.
                         dtOther.Rows(0).Item("RemAmount") = dtOther.Rows(0).Item("Amount")
                     End If
@@ -387,7 +387,7 @@ Public Class dLCMaster
                     ' other module must also save the base row, and a failed save there rolls back
                     ' both.
                     Select Case pModuleId
-                        Case LC_Module_Type.Open
+                        Case LC_Module_Type.LC_Account_Open
                             GoTo LBL_COMMIT
                         Case LC_Module_Type.Retirement
                             GoTo LBL_COMMIT
@@ -430,7 +430,7 @@ LBL_COMMIT:
         Try
             ' Status 9 takes the row out of every Status = 0 filter here and out of the limit sums
             ' in CheckLCLimit.
-            If pModuleId = LC_Module_Type.Open Then
+            If pModuleId = LC_Module_Type.LC_Account_Open Then
                 strSql = "update LCMaster" & _
                          " Set Authorised = 0,Status = 9, " & _
                          " Supervisor = " & pSupervisor & ", " & _
@@ -530,14 +530,14 @@ LBL_COMMIT:
             cn = cnOpenSP()
             trans = cn.BeginTransaction
             Select Case pModuleId
-                Case LC_Module_Type.Open
+                Case LC_Module_Type.LC_Account_Open
                 Case LC_Module_Type.Retirement
                 Case Else
-                    dtOther = GetLcOtherTable(pLcNo, IIf(pModuleId = LC_Module_Type.Retirement, LC_Module_Type.Open, pModuleId))
+                    dtOther = GetLcOtherTable(pLcNo, IIf(pModuleId = LC_Module_Type.Retirement, LC_Module_Type.LC_Account_Open, pModuleId))
 
                     If Not dtOther Is Nothing AndAlso dtOther.Rows.Count > 0 Then
                         dtOther.Rows(0).BeginEdit()
-                        If pModuleId = LC_Module_Type.Ammendment Then
+                        If pModuleId = LC_Module_Type.Amendment Then
                             dtOther.Rows(0).Item("TenorType") = dtMain.Rows(0).Item("TenorType")
                             dtOther.Rows(0).Item("TenorDays") = dtMain.Rows(0).Item("TenorDays")
                             dtOther.Rows(0).Item("UsanceFrom") = dtMain.Rows(0).Item("UsanceFrom")
@@ -607,7 +607,7 @@ LBL_COMMIT:
                 dtMain.Rows(0).Item("CanAmount") = dtMain.Rows(0).Item("RemAmount")
                 dtMain.Rows(0).Item("RemAmount") = 0
             Else
-                If pModuleId = LC_Module_Type.Open Then
+                If pModuleId = LC_Module_Type.LC_Account_Open Then
                     ' Authorising an opening makes the whole Amount available as RemAmount.
                     dtMain.Rows(0).Item("RemAmount") = dtMain.Rows(0).Item("Amount")
                     If getBankNature() = BankNature.InternetBanking Then
@@ -636,25 +636,25 @@ LBL_COMMIT:
                 ' Payment and Retirement pass minus Amount.
                 If Val(dtMain.Rows(0).Item("LimitType").ToString) = LimitTypeEnum.Separate AndAlso Not getBankNature() = BankNature.CooperativeBank Then
                     If Not pModuleId = LC_Module_Type.Retirement Then
-                        If pModuleId = LC_Module_Type.Open Then
-                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.Open) Then GoTo cmdRollback
-                        ElseIf pModuleId = LC_Module_Type.Ammendment Then
-                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), Val(dtMain.Rows(0).Item("DiffAmount").ToString), 1, LC_Module_Type.Ammendment) Then GoTo cmdRollback
+                        If pModuleId = LC_Module_Type.LC_Account_Open Then
+                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.LC_Account_Open) Then GoTo cmdRollback
+                        ElseIf pModuleId = LC_Module_Type.Amendment Then
+                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), Val(dtMain.Rows(0).Item("DiffAmount").ToString), 1, LC_Module_Type.Amendment) Then GoTo cmdRollback
                         ElseIf pModuleId = LC_Module_Type.Payment Then
                             ' Payment sends the Open module so that, if this row's limit keys are
                             ' 0, the lookup goes to the base row.
-                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), -Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.Open) Then GoTo cmdRollback
+                            If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), -Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.LC_Account_Open) Then GoTo cmdRollback
                         End If
                     Else
                         ' Retirement passes zero limit keys, so UpdateCBSLimit reads Limitac and
                         ' LIMITNO from the credit's Open module row.
-                        If Not UpdateCBSLimit(pLcNo, 0, 0, -Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.Open) Then GoTo cmdRollback
+                        If Not UpdateCBSLimit(pLcNo, 0, 0, -Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.LC_Account_Open) Then GoTo cmdRollback
                     End If
                 End If
 cmdCommit:
                 ' The base row is saved after the main row and the limit update, so a False at any
                 ' of these steps rolls back the main row's save as well.
-                If Not pModuleId = LC_Module_Type.Open Then
+                If Not pModuleId = LC_Module_Type.LC_Account_Open Then
                     If Not UpdateDataTable(dtOther, False, cn, trans) Then GoTo cmdRollback
                 End If
 
@@ -742,7 +742,7 @@ cmdRollback:
 
             lngAuthoAmt = ExecuteScalar(strSql, True)
             ' This credit's own saved figure: Amount for Open, DiffAmount for Amendment.
-            If pModuleId = LC_Module_Type.Open Then
+            If pModuleId = LC_Module_Type.LC_Account_Open Then
                 If pTrnType = 1 Then
                     strSql = "select " & GetIsNullForSQL() & _
                              "(Amount,0) as Amount " & _
@@ -756,7 +756,7 @@ cmdRollback:
                              " where LcNo = " & pLcNo & _
                              "  AND ModuleId  = " & 0 & ""
                 End If
-            ElseIf pModuleId = LC_Module_Type.Ammendment Then
+            ElseIf pModuleId = LC_Module_Type.Amendment Then
                 If pTrnType = 1 Then
                     strSql = "Select " & GetIsNullForSQL() & _
                              "(DiffAmount,0) as Amount " & _
