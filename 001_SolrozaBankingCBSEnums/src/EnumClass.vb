@@ -1880,8 +1880,6 @@ Public Class EnumClass
         LoanClosing
         NewFD
         NewRD
-        LoanPrecloser
-        LoanSubsidy
     End Enum
 
     Public Enum ClearVoucherTypeEnum
@@ -2694,7 +2692,6 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnumVoucherTypes
-        Cash
         InterestDistribution
     End Enum
 
@@ -2758,14 +2755,11 @@ Public Class EnumClass
     End Enum
 
     Public Enum FDVoucherTypeEnum
-        Locker
         FDAdvance
-        FDClosure
         FDExchange
         FDDeposit
         FDMatureClosure
         FDPreMatureClosure
-        FDRenewal
         FDNomination
         FDSplit
         FDOrdinaryPre
@@ -5292,10 +5286,6 @@ Public Class EnumClass
         Debit
     End Enum
 
-    Public Enum VchType
-        Interest
-    End Enum
-
     Public Enum VouchersEnum
         CollectCharges
         CollectInsurance
@@ -5338,29 +5328,18 @@ Public Class EnumClass
     End Enum
 
     Public Enum VoucherTypeEnum
-        JournalVch
         DebitInterestApplied
         VOSHGDepositInt
-        ContraVoucher
-        CreditVoucher
-        Draft
         MailTrf
         TelTrf
-        ClearingVoucher
         Credit
         Debit
-        AccountClosed
         CVT
         Computerised
         Manual
         Corporate
         GVoucher
-        Voucher
-        JournalCredit
-        TransferCredit
-        TransferDebit
         RecordedInt
-        PayChq
         InterestAccrued
     End Enum
 
@@ -5379,7 +5358,7 @@ Public Class EnumClass
         LoanRepayment
         Loan_Interest_Party
         Penal_Interest
-        AutoTransferVoucher
+        AutoTransferVoucher = 38
         CleaingTransferVoucherType
         PaymentVoucher
         BDAC
@@ -5438,7 +5417,6 @@ Public Class EnumClass
         LoanClgReversal
         RDInstlReversal
         Cash_Credit_Voucher
-        VoucherPayment
         CommemoriveDespatchReceipt
         vtCommemoCustIsuueHoLost
         ServiceLogVch
@@ -5451,7 +5429,6 @@ Public Class EnumClass
         LooseChequeWithdrawal
         InwardClearing
         BankersCheque
-        GovtReceipt
         PayOrder
         GiftCheque
         UtilityPayment
@@ -5475,17 +5452,14 @@ Public Class EnumClass
         InwardClgCredit
         InwardInwardClg
         ReturnOutwardClg
-        PostalOrder
         Telegraphic
         DraftTelegraphicTransfer
         Government
-        Utility
         UtilityCharges
         ContraVoucher
         JournalVoucher
         FundTransferDr
         Reversal
-        LooseBookPayment
         MTT
         MailTransfer
         Fxr
@@ -5537,7 +5511,6 @@ Public Class EnumClass
         DueInstalmentPaid
         PrincipleDisbursed
         RecoveryDisbCancel
-        LoanRec
         Loanac
         ODAc
         LoanReversalDebitVoucher
@@ -5567,7 +5540,6 @@ Public Class EnumClass
         LoanSubInterestCollection
         PPFInterestPayment
         PPFLoanRepayment
-        PPFSubDeposit
         PPFLoanDisbursment
         MTTT_TransferPayment
         MTTT_TransferReceipt
@@ -5622,7 +5594,6 @@ Public Class EnumClass
         ptExcessCash
         RDAgentComm
         RDInstallmentPayment
-        None
         CashDeposit
         CashDeposit_Multiple
         CancelVoucher
@@ -5677,7 +5648,6 @@ Public Class EnumClass
         Term_Deposit_Interest_Provision
         Term_Deposit_Transfer_Deposit
         Term_Deposit_Maturity_Transfer
-        Term_Deposit_Interest_Transfer_to_SB
         Cumulative_Deposite_Interest_Payment_with_tds
         Term_Deposit_Renewal
         MIS_Deposits_Premature_Withdrawal_with_tds
@@ -5686,7 +5656,6 @@ Public Class EnumClass
         DebitConsolidated
         TotalAmount
         InterestPayment
-        OrderPurchase
         DraftPayment
         MTSOPurchase
         MTSOPayment
@@ -5716,7 +5685,6 @@ Public Class EnumClass
         DDS
         PCWith2BrS
         AnyReport
-        GeneralVoucher
         BalanceSheet
         Interest
         TDTransfer
@@ -5726,7 +5694,6 @@ Public Class EnumClass
         IntApplInRecon
         IntPaid
         Smch
-        JV
         CB
         CadVoucherType
         TransfertoAccount
@@ -5741,13 +5708,11 @@ Public Class EnumClass
         BankGuaranteeMarginChange
         VTIBCRealisation
         VTLetterOfCreditAcCancel
-        SystemGenerated
         GLTransfer
         LoanProcessingCharges
         enmVTTransferClearingVoucher
         LoanRebate
         LoanSubsidy
-        PayVoucher
         Lot_Received
         Lot_Merged
         LotSend
@@ -5779,7 +5744,6 @@ Public Class EnumClass
         PAYMENTTOACCOUNT
         PAYORDERISSUE
         PAYMENTTOLOCKER
-        DDPO
         INTERBRANCCRED
         INTERBANKRTGSDRAFTISSUE
         StopPaymentCharges
@@ -5833,15 +5797,11 @@ Public Class EnumClass
         vtSTDDisbursementInterest
         vtCreditAdvices
         vtOverdueFDClosing
-        vtRDInstallmentPayable
         vtOverdueLoanRecovery
         vtCreditBILLSBOBC
         CRTransfer
         TransferChallan
         CreditReceiptVoucher
-        GovtCollection
-        HOTrans
-        UtilityCollection
         OpenDD
         OpenTC
         MTReceipt
@@ -5866,7 +5826,6 @@ Public Class EnumClass
         Reinvestment_Principal
         Fixed_Dep_Intt_Cr
         FDCumInttTransferInSB
-        NA
         ExcessInterestReversal
         PrematureWithdrawal
         MaturedDepositPayment
@@ -5907,7 +5866,6 @@ Public Class EnumClass
         PostageChargesEntry
         PenalInterestChargesEntry
         RDInstalmentDelete
-        RDReceived
         SundryPayment
         FDRDInstallment
         TDSDeposit
@@ -5991,11 +5949,8 @@ Public Class EnumClass
         vchLnDepIntersetPayable
         vchInterestTDS
         vchMoneyBackPayment
-        gVchHODraftPayment
-        gVchGenericVoucher
         gVchIBITPayment
         gVchIBITReversal
-        gVchICCPayment
         gVchBulkPayment
         gVchBLInterestServiced
         gVchBLInterestCharged
@@ -6006,12 +5961,10 @@ Public Class EnumClass
         gVchARBReleasePayment
         gVchFDIPayment
         gVchDailyFDIPayment
-        gVchLockerRentPay
         gVchBLPrincipalRepayment
         PayOrderCancel
         PayOrderPayment
         DDCancel
-        BCVoucher
         BreakDepositPenal
         Remittance
         LockerPenal
@@ -6033,7 +5986,6 @@ Public Class EnumClass
         DepositTransferToVoucher
         WithdrawalTransferFromVoucher
         AdvicePayment
-        TransferFromVoucher
         PPCommuted
         PPCOMMUTEDCREDIT
         Locker
@@ -6056,7 +6008,6 @@ Public Class EnumClass
         vCustPIS
         vDDIsuue
         vreversalDDissue
-        vIBIT
         CashDepositSlip
         NonCash
         LoanInstallment
@@ -6065,7 +6016,6 @@ Public Class EnumClass
         PtrCommCash
         TellerClosingCashTfr
         VchType_ContraCash
-        pwdCashTrn
         ServiceChargesRemIncomeVoucher
         TransactionRestrictedForNPAManualBatch
         Cheque
@@ -6455,10 +6405,8 @@ Public Class EnumClass
 
     Public Enum enuVoucherType
         VchInterestCredit
-        VchPenalInterest
         VchTermAcDebitInterest
         VchInterestRealisation
-        InterestType
     End Enum
 
     Public Enum eAuthorised

@@ -468,7 +468,7 @@ Public Class bClientShareTrans
                     .Amount = intSharePurchase + intBrokerageAmount
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                     .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
-                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1
                     .EntryNode = 1
@@ -515,7 +515,7 @@ Public Class bClientShareTrans
                     .CurrencyCode = objAcc.CurrencyCode
                     .Amount = intSharePurchase
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
-                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                     .Particulars = "Trading Account : " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                     .ServiceTaxVoucherInfo = ""
                     .TDBatchNumber = intTDBatchNo
@@ -543,7 +543,7 @@ Public Class bClientShareTrans
                         .AcNo = intBrokeragePLAcno
                         .Amount = intBrokerageAmount
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
-                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                         .Particulars = "Buy Brokerage " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                         .ServiceTaxVoucherInfo = ""
                         .TDBatchNumber = intTDBatchNo
@@ -640,7 +640,7 @@ Public Class bClientShareTrans
                     .Amount = intSharePurchase + intBrokerageAmount
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                     .TrnType = Enums.EnumClass.TransactionTypeEnum.CLEARING
-                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                     .VoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.Investment
                     .OperatorID = 1
                     .EntryNode = 1
@@ -681,7 +681,7 @@ Public Class bClientShareTrans
                     .Amount = intSharePurchase
                     .CurrencyCode = objAcc.CurrencyCode
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
-                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                    .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                     .Particulars = "Trading Account : " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                     .ServiceTaxVoucherInfo = ""
                     .TDBatchNumber = intTDBatchNo
@@ -708,7 +708,7 @@ Public Class bClientShareTrans
                         .AcNo = intBrokeragePLAcno
                         .Amount = intBrokerageAmount
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
-                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.VoucherPayment
+                        .VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher
                         .Particulars = "Buy Brokerage " & pPartyAcno & ",Share script purchase : " & pScript & " Qty " & pQty & " Rate " & pRate.ToString("0.00")
                         .ServiceTaxVoucherInfo = ""
                         .TDBatchNumber = intTDBatchNo

@@ -201,7 +201,7 @@ Partial Public Class bDailyTransactions
         Try
             IsValidCredits = True
             Select Case VoucherType
-                Case VoucherTypesEnum.GovtReceipt
+                Case VoucherTypesEnum.Government
                     IsValidCredits = IsValidForGovt()
                 Case VoucherTypesEnum.DemandDraft, VoucherTypesEnum.PayOrder, VoucherTypesEnum.PaymentVoucher, VoucherTypesEnum.BankersCheque, VoucherTypesEnum.GiftCheque
                     ' Bankers cheques and payment vouchers of a Banking bank skip instrument-issue

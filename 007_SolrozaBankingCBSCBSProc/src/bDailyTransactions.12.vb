@@ -66,7 +66,7 @@ Partial Public Class bDailyTransactions
             ' authorisation only vouchers taken from the listed modules qualify, and offline
             ' posting skips the block.
             If VoucherType = EnumClass.VoucherTypesEnum.DemandDraft _
-                Or VoucherType = EnumClass.VoucherTypesEnum.PostalOrder _
+                Or VoucherType = EnumClass.VoucherTypesEnum.PayOrder _
                 Or (Not RemitDetails Is Nothing AndAlso RemitDetails.ModuleType = EnumClass.ModuleTypesEnum.DemandDraft) Then
                 'To insert the instrument details for remittances
                 If (TrnProcessType = EnumClass.TransProcessEnum.DataEntry _
@@ -103,7 +103,7 @@ Partial Public Class bDailyTransactions
                                 Dim ObjRemitParameters As New bRemitParameters
 
                                 Select Case VoucherType
-                                    Case EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PostalOrder, EnumClass.VoucherTypesEnum.Telegraphic _
+                                    Case EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PayOrder, EnumClass.VoucherTypesEnum.Telegraphic _
                                         , EnumClass.VoucherTypesEnum.Pointer, EnumClass.VoucherTypesEnum.DraftTelegraphicTransfer
 
                                         If VoucherType = EnumClass.VoucherTypesEnum.DemandDraft Then
@@ -115,7 +115,7 @@ Partial Public Class bDailyTransactions
                                             ParamRecordFound = ObjRemitParameters.GetRecord(9999, EnumClass.RemittanceParam.LocalChequeCommission, .Acno)
                                         ElseIf VoucherType = EnumClass.VoucherTypesEnum.DraftTelegraphicTransfer Then
                                             ParamRecordFound = ObjRemitParameters.GetRecord(9999, EnumClass.RemittanceParam.BCCommission, .Acno)
-                                        ElseIf VoucherType = EnumClass.VoucherTypesEnum.PostalOrder Then
+                                        ElseIf VoucherType = EnumClass.VoucherTypesEnum.PayOrder Then
                                             ParamRecordFound = ObjRemitParameters.GetRecord(9999, EnumClass.RemittanceParam.OnUsChequeCommission, .Acno)
                                         ElseIf VoucherType = EnumClass.VoucherTypesEnum.Pointer Then
                                             ParamRecordFound = ObjRemitParameters.GetRecord(9999, EnumClass.RemittanceParam.OnLineCommission, .Acno)
@@ -178,7 +178,7 @@ Partial Public Class bDailyTransactions
             ' order's remittance data.
             If (CrDr >= EnumClass.TransactionNatureEnum.Credit _
                 And CrDr <= EnumClass.TransactionNatureEnum.Both _
-                And VoucherType = EnumClass.VoucherTypesEnum.PostalOrder) _
+                And VoucherType = EnumClass.VoucherTypesEnum.PayOrder) _
                 And ((UpdateMode = EnumClass.DataUpdateEnum.Update _
                 And TrnProcessType = EnumClass.TransProcessEnum.Authorisation) _
                 Or (UpdateMode = EnumClass.DataUpdateEnum.Insert _
@@ -218,7 +218,7 @@ Partial Public Class bDailyTransactions
             If (CrDr = EnumClass.TransactionNatureEnum.TransferCredit _
                 Or CrDr = EnumClass.TransactionNatureEnum.TransferDebit _
                 Or CrDr = EnumClass.TransactionNatureEnum.TransferContra) _
-                And VoucherType = EnumClass.VoucherTypesEnum.PostalOrder Then
+                And VoucherType = EnumClass.VoucherTypesEnum.PayOrder Then
                 'PostOnlineTransfer
 
                 With PayOrderDetails
@@ -480,7 +480,7 @@ Partial Public Class bDailyTransactions
 
             If ((CrDr >= EnumClass.TransactionNatureEnum.Credit) _
                 And (CrDr <= EnumClass.TransactionNatureEnum.Both)) _
-                And VoucherType = EnumClass.VoucherTypesEnum.Utility Then
+                And VoucherType = EnumClass.VoucherTypesEnum.UtilityPayment Then
                 If (TrnProcessType = EnumClass.TransProcessEnum.DataEntry _
                     Or TrnProcessType = EnumClass.TransProcessEnum.Verification _
                     Or TrnProcessType = EnumClass.TransProcessEnum.AccountEntry _

@@ -68,7 +68,7 @@ Partial Public Class bDailyTransactions
                     End If
                     ' Loose-leaf marking runs separately from the cheque book block above. The
                     ' leaf is looked up by branch and number, without the account.
-                    If Me.VoucherType = VoucherTypesEnum.LooseBookPayment Then
+                    If Me.VoucherType = VoucherTypesEnum.LooseChequeWithdrawal Then
                         Dim objLsChq As New bLooseChequeBook
 
                         If objLsChq.GetRecordForMarking(Me.BranchCode, Me.ChequeNumber, Me.ChequeAlpha) Then

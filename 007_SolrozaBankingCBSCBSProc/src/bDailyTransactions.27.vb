@@ -26,7 +26,7 @@ Partial Public Class bDailyTransactions
                 Exit Function
             End If
             'TRANSACTION UPDATES IN LOAN TRANSACTION TABLE                        
-            If (VoucherType = EnumClass.VoucherTypesEnum.LoanRec Or VoucherType = EnumClass.VoucherTypesEnum.Loanac Or VoucherType = EnumClass.VoucherTypesEnum.ODAc) _
+            If (VoucherType = EnumClass.VoucherTypesEnum.ReceiptLoanRepay Or VoucherType = EnumClass.VoucherTypesEnum.Loanac Or VoucherType = EnumClass.VoucherTypesEnum.ODAc) _
                     And TrnType <> 23 Then
                 'FOLLOWING CONDITION IS ADDED AS TR OF LOAN INTEREST DONE FROM LOAN A/C from Procesing fee received from batch 
                 NewLoanDetail = New bTrnLoanDetails
@@ -44,7 +44,7 @@ Partial Public Class bDailyTransactions
                             .Principle = Amount
                         End If
                     End If
-                    If VoucherType = EnumClass.VoucherTypesEnum.LoanRec Then
+                    If VoucherType = EnumClass.VoucherTypesEnum.ReceiptLoanRepay Then
                         .RecCharges = mvarLoanRecCharges
                         .RecInterest = mvarLoanRecInterest
                         .RecPenal = mvarLoanRecPenal
@@ -70,7 +70,7 @@ Partial Public Class bDailyTransactions
                         If Accounts.LoanDetails.GetRecord(AcNo) Then
                             If CrDr <= EnumClass.TransactionNatureEnum.Credit Then
                                 Select Case VoucherType
-                                    Case EnumClass.VoucherTypesEnum.LoanRec
+                                    Case EnumClass.VoucherTypesEnum.ReceiptLoanRepay
                                         ' These receipt fields are filled only for LoanRec, from
                                         ' the mvarLoanRec breakup.
                                         Accounts.LoanDetails.RecPrinciple = Accounts.LoanDetails.RecPrinciple + .RecPrinciple
@@ -140,7 +140,7 @@ Partial Public Class bDailyTransactions
                                         Accounts.LoanDetails.PaidInstalment = Int(Accounts.LoanDetails.DueInstalment + (RecAmount - DueAmount) / Accounts.LoanDetails.InstalmentAmount)
                                     End If
                                 End If
-                                If VoucherType = EnumClass.VoucherTypesEnum.LoanRec Then
+                                If VoucherType = EnumClass.VoucherTypesEnum.ReceiptLoanRepay Then
                                     ' The repayment schedule is marked only when the receipt
                                     ' covers at least one instalment, and penal recovered is taken
                                     ' off first.

@@ -145,7 +145,7 @@ Partial Public Class bDailyTransactions
                     Me.BranchCode = lgBranchId
                     CurrencyCode = gAcCurrency(loanAcno)
                     Me.TrnDate = vrWorkDate
-                    Me.VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher
+                    Me.VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                     Me.VoucherTakenFrom = EnumClass.ModuleTypesEnum.TERM_LOANS
                     Me.CrDr = IIf(crDrFlag = 1, EnumClass.TransactionNatureEnum.CREDIT, EnumClass.TransactionNatureEnum.DEBIT)
                     Me.Amount = Math.Abs(crTrnAmt)
@@ -277,7 +277,7 @@ Partial Public Class bDailyTransactions
             ' is BAI and 3 is HP. Any other value keeps the VoucherType and Particulars already on
             ' the object.
             If (intLoanInd = 1 Or intLoanInd = 4) Then 'Soft loan or CC loan--same flow
-                Me.VoucherType = CBS.Enums.EnumClass.VoucherTypesEnum.GeneralVoucher
+                Me.VoucherType = CBS.Enums.EnumClass.VoucherTypesEnum.TransferVoucher
                 'Store rep no and value days in the particulars field
                 'Now store scroll nos for trsn1 and trsn2 in the paticulars field
 
@@ -352,7 +352,7 @@ Partial Public Class bDailyTransactions
                 AcNo = intPaidAcno
                 BranchCode = lgBranchId
                 TrnDate = vrWorkDate 'System proeccing date first then working date
-                VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher
+                VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                 VoucherTakenFrom = EnumClass.ModuleTypesEnum.TERM_LOANS
                 CrDr = EnumClass.TransactionNatureEnum.CREDIT
                 Amount = Math.Abs(crTrnAmt)

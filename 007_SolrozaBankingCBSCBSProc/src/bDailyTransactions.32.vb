@@ -118,7 +118,7 @@ Partial Public Class bDailyTransactions
             Dim blnResult As Boolean
             blnResult = True
             ' Only IBIT vouchers are checked; every other voucher type is valid for deletion.
-            If VoucherType = EnumClass.VoucherTypesEnum.vIBIT Then
+            If VoucherType = EnumClass.VoucherTypesEnum.InterBranch Then
                 'If trn is outward which has responded
                 If IBIT.RespondAuto > 0 Then
                     blnResult = False

@@ -454,7 +454,7 @@ Partial Public Class bDailyTransactions
         Try
             IsValidPPF = True
 
-            If (mvarVoucherType = EnumClass.VoucherTypesEnum.LoanSubInterestCollection) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFInterestPayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanRepayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFSubDeposit) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFDepositWithdrawal) Or ((mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanDisbursment)) Then
+            If (mvarVoucherType = EnumClass.VoucherTypesEnum.LoanSubInterestCollection) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFInterestPayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanRepayment) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFDeposit) Or (mvarVoucherType = EnumClass.VoucherTypesEnum.PPFDepositWithdrawal) Or ((mvarVoucherType = EnumClass.VoucherTypesEnum.PPFLoanDisbursment)) Then
                 If myAccount Is Nothing Then
                     myAccount = New bAccounts
                     ' The PPF account is loaded by account number only, with no deposit number.
@@ -465,7 +465,7 @@ Partial Public Class bDailyTransactions
                     ' Below CashVoucher the deposit, loan disbursement and sub-interest limits
                     ' apply. At or above it the withdrawal and loan repayment limits apply.
                     If CrDr < EnumClass.TransactionNatureEnum.Cash Then
-                        If VoucherType = EnumClass.VoucherTypesEnum.PPFSubDeposit Then
+                        If VoucherType = EnumClass.VoucherTypesEnum.PPFDeposit Then
                             vPPFCntrlBO = New bPPFControl
                             vPPFCntrlBO.CurrencyCode = (myAccount.AccountType.CurrencyCode)
                             vPPFCntrlBO.GetRecord("")

@@ -401,7 +401,7 @@ ValidationEnd:
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0008") & "|"
                 isValidGeneral = False
             End If
-            If VoucherType = VoucherTypesEnum.None Then
+            If VoucherType = VoucherTypesEnum.NotSet Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0009") & "|"
                 isValidGeneral = False
             End If

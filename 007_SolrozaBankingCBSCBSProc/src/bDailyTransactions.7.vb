@@ -366,7 +366,7 @@ Partial Public Class bDailyTransactions
                     Case VoucherTypesEnum.Term_Deposit_Interest_Provision
                     Case VoucherTypesEnum.Term_Deposit_Transfer_Deposit
                     Case VoucherTypesEnum.Term_Deposit_Maturity_Transfer
-                    Case VoucherTypesEnum.Term_Deposit_Interest_Transfer_to_SB
+                    Case VoucherTypesEnum.InterestPayment
                         ' This reads the public Accounts field, not myAccount. The interest
                         ' distribution is checked only when interest payment is enabled, the
                         ' transaction is not a modification, and a distribution is given.

@@ -139,7 +139,7 @@ wteltevia:
                         If IsValidChequeNumber() = False Then
                             IsValidDebitsCash = False
                         End If
-                    Case EnumClass.VoucherTypesEnum.OrderPurchase
+                    Case EnumClass.VoucherTypesEnum.PayOrderPayment
                         If IsValidPayOrderPayment() = False Then
                             IsValidDebitsCash = False
                         End If
@@ -336,7 +336,7 @@ wteltevia:
                             End If
                         End If
                     End If
-                Case EnumClass.VoucherTypesEnum.OrderPurchase
+                Case EnumClass.VoucherTypesEnum.PayOrderPayment
                     If IsValidPayOrderPayment() = False Then
                         IsValidDebitsTransfer = False
                     End If
@@ -444,7 +444,7 @@ wteltevia:
                             End If
                         End If
                     End If
-                Case EnumClass.VoucherTypesEnum.OrderPurchase
+                Case EnumClass.VoucherTypesEnum.PayOrderPayment
                     If IsValidPayOrderPayment() = False Then
                         IsValidDebitsClearing = False
                         Exit Function

@@ -178,7 +178,7 @@ Partial Public Class bFDInterest
                         .DepositNumber = 0
                         .TrnDate = Me.WorkingDate
                         .Amount = vCurAmt
-                        .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
+                        .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher 'Transfer Voucher
                         .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                         .OperatorID = Me.Operator_Renamed
                         .Supervisor = Me.Operator_Renamed
@@ -233,7 +233,7 @@ Partial Public Class bFDInterest
                                 .DepositNumber = 0
                                 .TrnDate = Me.WorkingDate
                                 .Amount = pCurAmt
-                                .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher ' Transfer Voucher
+                                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher ' Transfer Voucher
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                                 .OperatorID = Me.Operator_Renamed
                                 .Supervisor = Me.Operator_Renamed
@@ -307,7 +307,7 @@ Partial Public Class bFDInterest
                 .DepositNumber = objDeposit.DepositNumber
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
+                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher 'Transfer Voucher
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
@@ -332,7 +332,7 @@ Partial Public Class bFDInterest
                         .DepositNumber = objDeposit.DepositNumber
                         .TrnDate = Me.WorkingDate
                         .Amount = pCurAmt
-                        .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
+                        .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher 'Transfer Voucher
                         .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                         .OperatorID = Me.Operator_Renamed
                         .Supervisor = Me.Operator_Renamed
@@ -384,7 +384,7 @@ Partial Public Class bFDInterest
                 .DepositNumber = 0
                 .TrnDate = Me.WorkingDate
                 .Amount = pCurAmt
-                .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
+                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher 'Transfer Voucher
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed
@@ -464,7 +464,7 @@ Partial Public Class bFDInterest
                         .CrDr = EnumClass.TransactionNatureEnum.Debit
                     End If
                 End If
-                .VoucherType = EnumClass.VoucherTypesEnum.GeneralVoucher 'Transfer Voucher
+                .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher 'Transfer Voucher
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                 .OperatorID = Me.Operator_Renamed
                 .Supervisor = Me.Operator_Renamed

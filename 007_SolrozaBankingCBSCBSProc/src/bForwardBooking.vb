@@ -1324,7 +1324,7 @@ Public Class bForwardBooking
             End If
             ' JV and CB vouchers need a reference number and description. CB also needs a
             ' government head and sub head that exist.
-            If Me.VoucherType = VoucherTypesEnum.JV Or Me.VoucherType = VoucherTypesEnum.CB Then
+            If Me.VoucherType = VoucherTypesEnum.JournalVoucher Or Me.VoucherType = VoucherTypesEnum.CB Then
                 If Trim(Me.RefNo) = "" Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0675") & "|"    'Voucher no. should be entered.
                     isValidGeneral = False

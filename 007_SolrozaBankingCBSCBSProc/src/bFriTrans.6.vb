@@ -586,7 +586,7 @@ Cont:
                         .Supervisor = UserId
                         .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
-                        .VoucherType = EnumVoucherTypes.Cash
+                        .VoucherType = VoucherTypesEnum.CashVoucher
                         .TrnProcessType = EnumTransProcess.Cheque
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The insert fills in ScrollID and TDBatchNumber. Reading them back lets
@@ -625,7 +625,7 @@ Cont:
                         .Supervisor = UserId
                         .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
-                        .VoucherType = EnumVoucherTypes.Cash
+                        .VoucherType = VoucherTypesEnum.CashVoucher
                         .TrnProcessType = EnumTransProcess.Cheque
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
 

@@ -706,7 +706,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         oLastTrnSrl = .TrnAuto
                         .AcNo = mvarOContraAcno
-                        .VoucherType = VoucherTypesEnum.SystemGenerated
+                        .VoucherType = VoucherTypesEnum.SystemVoucher
                         ' Swaps 3 and 6 so the contra entry takes the opposite side. A CrDr other
                         ' than 3 or 6 is carried to the contra entry unchanged. The two lines
                         ' cannot both fire, because the first sets .CrDr, not mvarCrDr.
@@ -750,7 +750,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         oLastTrnSrl = .TrnAuto
                         .AcNo = mvarRContraAcno
-                        .VoucherType = VoucherTypesEnum.SystemGenerated
+                        .VoucherType = VoucherTypesEnum.SystemVoucher
                         If mvarCrDr > 3 Then .CrDr = 6
                         If mvarCrDr < 4 Then .CrDr = 3
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then

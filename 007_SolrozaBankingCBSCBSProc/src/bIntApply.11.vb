@@ -305,14 +305,14 @@ NextRow:
                     vnDTAcNo = avRs(intCnt).Item("AcNo")
                     vnDTTrnType = EnumClass.TransactionTypeEnum.acTypeDr
                     vnDTBrCode = avRs(intCnt).Item("BranchCode")
-                    vnDTVchType = EnumClass.VoucherTypeEnum.JournalVch
+                    vnDTVchType = EnumClass.VoucherTypesEnum.JournalVoucher
                     sSaveDailyTrn()
                     vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                     vsDTParticular = "Accumulated Int. for A/c " & avRs(intCnt).Item("AcNo")
                     vnDTAcNo = pvGlCode
                     vnDTTrnType = EnumClass.TransactionTypeEnum.acTypeDr
                     vnDTBrCode = avRs(intCnt).Item("BranchCode")
-                    vnDTVchType = EnumClass.VoucherTypeEnum.ContraVoucher
+                    vnDTVchType = EnumClass.VoucherTypesEnum.ContraVoucher
                     sSaveDailyTrn()
 
 

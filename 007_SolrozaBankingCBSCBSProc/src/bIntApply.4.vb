@@ -216,7 +216,7 @@ Partial Public Class bIntApply
                     vnDTAcNo = RDView(i)("AcNo")
                     vnDTTrnType = TransactionsTypeEnum.IntAppl
                     vnDTBrCode = RDView(i)("BranchCode")
-                    vnDTVchType = enuVoucherType.VchPenalInterest
+                    vnDTVchType = VoucherTypesEnum.Penal_Interest
                     ' Term accounts use their own debit voucher type.
                     If RDView(i)("BaseType") = BaseTypeEnum.Term Then
                         vnDTVchType = enuVoucherType.VchTermAcDebitInterest
@@ -279,7 +279,7 @@ Partial Public Class bIntApply
                     vnDTTrnType = TransactionsTypeEnum.IntAppl
 
                     vnDTBrCode = RDView(i)("BranchCode")
-                    vnDTVchType = enuVoucherType.VchPenalInterest
+                    vnDTVchType = VoucherTypesEnum.Penal_Interest
 
                     sSaveDailyTrn()
 

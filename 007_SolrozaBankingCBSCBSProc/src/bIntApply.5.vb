@@ -150,7 +150,7 @@ Partial Public Class bIntApply
                         vnDTAcNo = drAcType("InterestReceivedAccount")
                         vnDTTrnType = EnumClass.AccountTrnTypeEnum.Accumulated
                         vnDTBrCode = drAcMst("BranchCode")
-                        vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
+                        vnDTVchType = EnumClass.VoucherTypesEnum.PaymentVoucher 'Payment
                         ' This jumps past the credit leg to the interest received account. Control
                         ' always reaches the interest posting at skippingmsg.
                         If (mBankNature = EnumClass.BankNatureEnum.PACs Or oldodint = 1) And (applyintattrn = 1) And (mIntGenForPayRecVchr = 1) Then
@@ -258,7 +258,7 @@ skippingmsg:
                                 vsDTParticular = "Penal Interest Voucher"
                                 vnDTCrDr = EnumClass.TransactionNatureEnum.Debit
                                 vnDTAcNo = drAcMst("AcNo")
-                                vnDTVchType = EnumClass.VoucherTypeEnum.PayChq
+                                vnDTVchType = EnumClass.VoucherTypesEnum.PaymentVoucher
 
                                 If (mBankNature = EnumClass.BankNatureEnum.PACs Or oldodint = 1) And (applyintattrn = 1) And (mIntGenForPayRecVchr = 1) Then
                                 Else
@@ -267,7 +267,7 @@ skippingmsg:
 
                                 vnDTCrDr = EnumClass.TransactionNatureEnum.Credit
                                 vnDTAcNo = drAcType("PenalInterestAccount")
-                                vnDTVchType = EnumClass.VoucherTypeEnum.PayChq 'Payment
+                                vnDTVchType = EnumClass.VoucherTypesEnum.PaymentVoucher 'Payment
 
 
                                 ' This skips the credit leg to the penal interest account. Control

@@ -151,7 +151,7 @@ Partial Public Class bIntApply
                                         End If
                                         ' Every line is an interest-type auto JV under the source
                                         ' account's branch.
-                                        vnDTVchType = enuVoucherType.InterestType
+                                        vnDTVchType = VoucherTypesEnum.Interest
                                         vnDTTrnType = enuTransactionType.AutoJV
                                         vnDTBrCode = drAcMst("BranchCode")
                                         sSaveDailyTrn()

@@ -264,7 +264,7 @@ Public Class bLoanRebate
 								' The voucher becomes a banker's cheque with no commission,
 								' and the actual account holder is named as both remitter and
 								' payee.
-								.VoucherType = VoucherTypesEnum.BCVoucher
+								.VoucherType = VoucherTypesEnum.PayOrder
 								If .RemitDetails Is Nothing Then
 									.RemitDetails = New bTrnRemitDetails()
 								End If

@@ -1388,7 +1388,7 @@ Public Class bLocker
             POBO.TrnType = 3
             POBO.Particulars = "Locker Rent Appropriation GL Voucher For A/c " & Acno & "  (" & LockerType & "-" & LockerNumber & ")"
             POBO.VoucherTakenFrom = ModuleTypesEnum.Locker
-            POBO.VoucherType = VoucherTypesEnum.GeneralVoucher
+            POBO.VoucherType = VoucherTypesEnum.TransferVoucher
             POBO.TrnProcessType = TransProcessEnum.SystemGeneratedTransaction
             POBO.Authorised = 1
             POBO.DenominationFlag = 0

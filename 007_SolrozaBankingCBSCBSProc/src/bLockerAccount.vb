@@ -883,7 +883,7 @@ Public Class bLockerAccount
                             mdailyTransData.CrDr = TransactionNatureEnum.Credit
                             mdailyTransData.TrnType = 3
                             mdailyTransData.Particulars = "Locker Rent S.tax Voucher on Appropriation  Amount Transfer To Rent Pl A/c "
-                            mdailyTransData.VoucherType = VoucherTypesEnum.PayVoucher
+                            mdailyTransData.VoucherType = VoucherTypesEnum.PaymentVoucher
                             mdailyTransData.TrnProcessType = TransProcessEnum.EntriesFromOtherDept
                             mdailyTransData.VoucherTakenFrom = ModuleTypesEnum.ClearingAdjustments
                             mdailyTransData.ChequeDate = mWorkingdate
@@ -937,7 +937,7 @@ Public Class bLockerAccount
                                 mdailyTransData.CrDr = TransactionNatureEnum.Credit
                                 mdailyTransData.TrnType = 3
                                 mdailyTransData.Particulars = "Locker Rent S.tax Voucher on Appropriation  Amount for " & SbRenwListDr("LockerType") & " - " & SbRenwListDr("LockerNumber")
-                                mdailyTransData.VoucherType = VoucherTypesEnum.PayVoucher
+                                mdailyTransData.VoucherType = VoucherTypesEnum.PaymentVoucher
                                 mdailyTransData.TrnProcessType = TransProcessEnum.EntriesFromOtherDept
                                 mdailyTransData.VoucherTakenFrom = ModuleTypesEnum.ClearingAdjustments
                                 mdailyTransData.Authorised = 1

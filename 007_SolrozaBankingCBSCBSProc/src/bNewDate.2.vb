@@ -104,7 +104,7 @@ Partial Public Class bNewDate
                             TrnType = TransactionTypeEnum.Transfer
                             Particulars = "Renewal done on Request"
                             LedgerNumber = objDaily.Accounts.Ledger
-                            VoucherType = VoucherTypeEnum.ContraVoucher
+                            VoucherType = VoucherTypesEnum.ContraVoucher
                             ' Batch numbers are zeroed before each deposit's first entry. The
                             ' interest credit and the renewal credit that follow do not reset
                             ' them.
@@ -136,7 +136,7 @@ Partial Public Class bNewDate
                                         CreditDebit = TransactionTypeEnum.Credit
                                         TrnType = TransactionTypeEnum.Transfer
                                         Particulars = "Interest For Deposit " & .Acno & "/" & .DepositNumber
-                                        VoucherType = VoucherTypeEnum.ContraVoucher
+                                        VoucherType = VoucherTypesEnum.ContraVoucher
 
                                         DailyTransaction(False)
                                     End If

@@ -187,14 +187,14 @@ Partial Public Class bNewDate
                     ' account.
                     Me.Amount = MaturityAmount - DepositAmount
                     Me.Particulars = "Capital Notes FD Interest Payment Against A/c#" & vAcno & " @ " & InterestRate & "%"
-                    Me.VoucherType = EnumClass.VoucherTypeEnum.CreditVoucher 'Transfer Voucher
+                    Me.VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher 'Transfer Voucher
                     DailyTransaction(True)
 
                     AcNo = MaturityAcno
                     Me.CreditDebit = EnumClass.TransactionNatureEnum.Deposit
                     Me.Amount = MaturityAmount
                     Me.Particulars = "Capital Notes FD Maturity Amount From A/c#" & vAcno
-                    Me.VoucherType = EnumClass.VoucherTypeEnum.CreditVoucher 'Transfer Voucher
+                    Me.VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher 'Transfer Voucher
                     DailyTransaction(True)
 
                     ' The deposit is closed only after all three postings. An exception in any

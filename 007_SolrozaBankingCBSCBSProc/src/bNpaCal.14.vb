@@ -439,7 +439,7 @@ Partial Public Class bNpaCal
                     Else
                         .Particulars = "NPA Principal Provision Against A/c# " & pAcno
                     End If
-                    .VoucherType = VoucherTypesEnum.SystemGenerated
+                    .VoucherType = VoucherTypesEnum.SystemVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.NPA
                     .OperatorID = pOpr
                     .EntryNode = pNode
@@ -485,7 +485,7 @@ Partial Public Class bNpaCal
                     Else
                         .Particulars = "NPA Principal Provision Against A/c# " & pAcno
                     End If
-                    .VoucherType = VoucherTypesEnum.SystemGenerated
+                    .VoucherType = VoucherTypesEnum.SystemVoucher
                     .VoucherTakenFrom = ModuleTypesEnum.NPA
                     .OperatorID = pOpr
                     .EntryNode = pNode

@@ -714,7 +714,7 @@ Partial Public Class bStandingInstruction
                                                 Case EnumDebitTo.MTTT
                                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DraftTelegraphicTransfer
                                                 Case EnumDebitTo.DemandDraft
-                                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DDPO
+                                                    objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DemandDraft
                                                 Case EnumDebitTo.PayOrder
                                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYORDER
                                                 Case EnumDebitTo.HeadOffice

@@ -29,7 +29,7 @@ Partial Public Class bibc
                     .CrDr = EnumClass.TransactionNatureEnum.Debit
                     .TrnDate = pWorkingDate
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.enmCA
-                    .VoucherType = EnumClass.VoucherTypesEnum.VoucherPayment
+                    .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                     .TrnType = 3 'For non installment transaction
                     .Amount = ChargesAmt
                     .Particulars = "Inward Bills Return Charges " & ibcnumber

@@ -187,7 +187,7 @@ Partial Public Class uCleringTransactions
                                     End If
                                 End If
                                 'UTILITY
-                                If VoucherType = EnumClass.VoucherTypesEnum.Utility Then
+                                If VoucherType = EnumClass.VoucherTypesEnum.UtilityPayment Then
                                     objTrnUtility = New bTrnUtility
                                     If objTrnUtility.GetRecord(ValueAuto, ValueDate, BranchCode) Then
                                         objTrnUtility.Valid = 1

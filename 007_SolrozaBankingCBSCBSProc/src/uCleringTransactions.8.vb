@@ -257,7 +257,7 @@ Partial Public Class uCleringTransactions
                         CorrUpdateSuccess = DailyInsForPartyDrClgAmt_Return(bBaseType)  'Day End Utility
 
                         'if special clearing then don't insert record to incomeLekage
-                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtRDInstallmentPayable Then
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDClosing Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtSTDDisbursementInterest Or (AcType = 1 And VoucherType = Enums.EnumClass.VoucherTypesEnum.PaymentVoucher) Or VoucherType = Enums.EnumClass.VoucherTypesEnum.RDInstallment Then
                         Else
 
                             ' FD, overdue FD closing, 1088 and 1089 vouchers skip charge posting
@@ -360,7 +360,7 @@ LABBEL:
                             CorrUpdateSuccess = LoanReturnEffects()
                             CorrUpdateSuccess = MarkUsedAmountInDisbSchd(2)
                         End If
-                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.vtRDInstallmentPayable Then
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.RDInstallment Then
                             CorrUpdateSuccess = ReverseRDInstlEffects()
                         End If
                         If mvarVoucherTakenFrom = Enums.EnumClass.ModuleTypesEnum.enuICC Then

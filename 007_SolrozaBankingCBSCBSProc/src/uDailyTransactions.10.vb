@@ -99,7 +99,7 @@ Partial Public Class uDailyTransactions
         Try
             ' Only CrDr values up to 3 record government details. The same rule applies to utility
             ' details below.
-            If VoucherType <> VoucherTypesEnum.GovtCollection Or mvarCrDr > 3 Then Exit Sub
+            If VoucherType <> VoucherTypesEnum.Government Or mvarCrDr > 3 Then Exit Sub
 
             If GovtDetailsObj Is Nothing Then GovtDetailsObj = New bTrnGovernment
 
@@ -155,7 +155,7 @@ Partial Public Class uDailyTransactions
         Dim bRetStatus As Boolean
         Try
 
-            If VoucherType <> VoucherTypesEnum.HOTrans Then Exit Sub
+            If VoucherType <> VoucherTypesEnum.Pointer Then Exit Sub
 
             If (TrnProcessType = TransProcessEnum.TransInserted Or TrnProcessType = TransProcessEnum.TransGenVchNo) And PostOffLine = False Then
                 'Insert HO REMIT TRANSACTION DETAILS *************************
@@ -218,7 +218,7 @@ Partial Public Class uDailyTransactions
 
         Dim bRetStatus As Boolean
         Try
-            If VoucherType <> VoucherTypesEnum.UtilityCollection Or mvarCrDr > 3 Then Exit Sub
+            If VoucherType <> VoucherTypesEnum.UtilityPayment Or mvarCrDr > 3 Then Exit Sub
 
             If UtilityDetailsObj Is Nothing Then UtilityDetailsObj = New bTrnUtility
 

@@ -248,7 +248,7 @@ LANVOVEXExit:
             ChequeDate = System.DBNull.Value
             ChequeNumber = 0
             CrDr = EnumClass.TransactionNatureEnum.NA
-            VoucherType = EnumClass.VoucherTypesEnum.NA
+            VoucherType = EnumClass.VoucherTypesEnum.NotSet
             VoucherTakenFrom = EnumClass.ModuleTypesEnum.NA
             TrnDate = System.DBNull.Value
 

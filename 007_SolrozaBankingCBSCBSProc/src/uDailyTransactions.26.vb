@@ -472,7 +472,7 @@ Partial Public Class uDailyTransactions
                             .Status = DepositTypeEnum.Cancelled
                         End If
 
-                    ElseIf VoucherType = VoucherTypesEnum.RDReceived Then
+                    ElseIf VoucherType = VoucherTypesEnum.RDInstallment Then
                         .DepositAmount = .DepositAmount - Amount
                         ' Only whole instalments are removed. Amount 1500 with InstallmentAmount
                         ' 500 lowers PaidInstallment by 3, and Amount 1200 lowers it by 2.

@@ -44,7 +44,7 @@ Partial Public Class uDailyTransactions
 
             ' Food-coupon vouchers, HO draft payments and voucher type 1028 may be posted without
             ' a token, even when the branch requires one.
-            If Trim(TokenID) = "" And VoucherTakenFrom <> ModuleTypesEnum.gFoodCouponVoucher And VoucherType <> VoucherTypesEnum.gVchHODraftPayment And VoucherType <> 1028 Then
+            If Trim(TokenID) = "" And VoucherTakenFrom <> ModuleTypesEnum.gFoodCouponVoucher And VoucherType <> VoucherTypesEnum.HOPayment And VoucherType <> 1028 Then
                 If TokenInputMandt Then ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0098") & "|" : IsValidMain = False
             End If
             If Trim(mvarTokenID) <> "" Then
@@ -63,7 +63,7 @@ Partial Public Class uDailyTransactions
             If IsValidChequeDate() = False Then IsValidMain = False
 
             Select Case VoucherType
-                Case VoucherTypesEnum.gVchGenericVoucher
+                Case VoucherTypesEnum.DebitVoucher
                     Select Case tBaseType
                         Case BaseTypeEnum.gClientDeposits
                             ' Client-deposit debits with no cheque are checked against the maximum
@@ -83,11 +83,11 @@ Partial Public Class uDailyTransactions
                     If IsValidPayOrderPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.DraftPayment
                     If IsValidDraftPayment() = False Then IsValidMain = False
-                Case VoucherTypesEnum.gVchHODraftPayment
+                Case VoucherTypesEnum.HOPayment
                     If IsValidHOPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     If IBIT.IsValid = False Then IsValidMain = False : ErrorStr = ErrorStr & IBIT.ErrorStr
-                Case VoucherTypesEnum.gVchICCPayment, VoucherTypesEnum.gVchBulkPayment 'bug 26666
+                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBulkPayment 'bug 26666
                     If tBaseType <> BaseTypeEnum.LoansAndAdvances Then
                         IsValidMain = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0103") & "|"
@@ -96,7 +96,7 @@ Partial Public Class uDailyTransactions
                         Exit Function
                     Else
                         If IsValidChequeNumber = False Then IsValidMain = False
-                        If mvarVoucherType = VoucherTypesEnum.gVchICCPayment Then
+                        If mvarVoucherType = VoucherTypesEnum.Ecs_Lcp Then
                             ' For ICC payments, a failed disbursement-amount check ends validation
                             ' at once and returns False.
                             If isValidLoanDisbAmount() = False Then IsValidMain = False : Exit Function
@@ -163,10 +163,10 @@ Partial Public Class uDailyTransactions
             End If
 
             Select Case VoucherType
-                Case VoucherTypesEnum.gVchICCPayment, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment 'bug 26666
+                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment 'bug 26666
                     Select Case tBaseType
                         Case BaseTypeEnum.LoansAndAdvances
-                            If VoucherType = VoucherTypesEnum.gVchICCPayment Then
+                            If VoucherType = VoucherTypesEnum.Ecs_Lcp Then
                                 If isValidLoanDisbAmount() = False Then IsValidMain = False
                             End If
                         Case Else
@@ -179,7 +179,7 @@ Partial Public Class uDailyTransactions
                 Case VoucherTypesEnum.gVchBLInterestServiced, VoucherTypesEnum.gVchBLInterestReversal, VoucherTypesEnum.gVchBLPrincipalReversal, VoucherTypesEnum.gVchARBReleasePayment
                     IsValidMain = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0107") & "|"
-                Case VoucherTypesEnum.gVchGenericVoucher
+                Case VoucherTypesEnum.DebitVoucher
                     If VoucherTakenFrom = 1022 Then
                         'if other payment the validate the account no 
                         If IsValidForOthPay(False) = False Then IsValidMain = False
@@ -242,7 +242,7 @@ Partial Public Class uDailyTransactions
 
             If IsValidChequeDate = False Then IsValidMain = False
             Select Case VoucherType
-                Case VoucherTypesEnum.gVchGenericVoucher
+                Case VoucherTypesEnum.DebitVoucher
                     ' A generic clearing debit is checked for a cheque number only when one was
                     ' given.
                     If ChequeNumber <> 0 Then
@@ -275,7 +275,7 @@ Partial Public Class uDailyTransactions
             ' Transactions that arrive through a channel (ChannelID not zero) always pass the date
             ' check.
             If ChannelID <> 0 Then Return True
-            If VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or ((GetBankNature() = BankNatureEnum.CentralCoopBank) And (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment)) Then
+            If VoucherType = VoucherTypesEnum.DebitVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or ((GetBankNature() = BankNatureEnum.CentralCoopBank) And (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment)) Then
                 If IsDateNull(ChequeDate) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0113") & "|"
                     Return False
@@ -301,7 +301,7 @@ Partial Public Class uDailyTransactions
         Dim objLooseChqBook As New bLooseChequeBook
         Try
             IsValidChequeNumber = True
-            If (VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1029 Or VoucherType = 1050 Or VoucherType = 1074) = False Then
+            If (VoucherType = VoucherTypesEnum.DebitVoucher Or VoucherType = 1029 Or VoucherType = 1050 Or VoucherType = 1074) = False Then
                 If GetBankNature() <> BankNatureEnum.CentralCoopBank Then GoTo Exit_IsValidChequeNumber
                 If (VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment) = False Then GoTo Exit_IsValidChequeNumber
             End If
@@ -320,7 +320,7 @@ Partial Public Class uDailyTransactions
                 WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0114") & "|"
                 GoTo Exit_IsValidChequeNumber
             End If
-            If (VoucherType = VoucherTypesEnum.gVchGenericVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment) = True Then
+            If (VoucherType = VoucherTypesEnum.DebitVoucher Or VoucherType = 1050 Or VoucherType = 1074 Or VoucherType = VoucherTypesEnum.gVchFDIPayment Or VoucherType = VoucherTypesEnum.gVchDailyFDIPayment) = True Then
                 ' The branch is taken from the account number here, while the stop-pay lookup
                 ' below uses BranchCode.
                 If ChequeBook.GetRecordForTransaction(gBranchCode(AcNo), AcNo, ChequeNumber, ChequeAlpha) = False Then
@@ -432,9 +432,9 @@ Exit_IsValidChequeNumber:
             Select Case VoucherType
                 Case VoucherTypesEnum.Government
                     If IsValidForGovt() = False Then IsValidMain = False
-                Case VoucherTypesEnum.DraftPayment, VoucherTypesEnum.PayOrderPayment, VoucherTypesEnum.gVchFDIPayment, VoucherTypesEnum.gVchHODraftPayment, VoucherTypesEnum.gVchDailyFDIPayment
+                Case VoucherTypesEnum.DraftPayment, VoucherTypesEnum.PayOrderPayment, VoucherTypesEnum.gVchFDIPayment, VoucherTypesEnum.HOPayment, VoucherTypesEnum.gVchDailyFDIPayment
                     If IsValidInstrumentIssue() = False Then IsValidMain = False
-                Case VoucherTypesEnum.Utility
+                Case VoucherTypesEnum.UtilityPayment
                     If IsValidForUtility() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     Dim IsValid As Boolean
@@ -443,7 +443,7 @@ Exit_IsValidChequeNumber:
                     mvarRefBranchName = gBranchName(IBIT.RefBranch)
                     If IsValid = False Then ErrorStr = ErrorStr & IBIT.ErrorStr
                     IsValidMain = IsValid
-                Case VoucherTypesEnum.gVchLockerRentPay
+                Case VoucherTypesEnum.LockerRent
                     IsValidMain = IsValidLocker()
                 Case VoucherTypesEnum.gVchBLPrincipalRepayment, VoucherTypesEnum.gVchBLInterestServiced, VoucherTypesEnum.gVchBLInterestReversal, VoucherTypesEnum.gVchBLPrincipalReversal, VoucherTypesEnum.gVchARBReleasePayment
                     If Accounts.BaseType <> BaseTypeEnum.LoansAndAdvances Then
@@ -451,11 +451,11 @@ Exit_IsValidChequeNumber:
                         IsValidMain = False
                         Exit Function
                     End If
-                Case VoucherTypesEnum.gVchICCPayment, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment
+                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0492") & "|"
                     IsValidMain = False
                     Exit Function
-                Case VoucherTypesEnum.gVchGenericVoucher
+                Case VoucherTypesEnum.DebitVoucher
                     If Accounts.BaseType = BaseTypeEnum.LoansAndAdvances Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0102") & "|"
                         IsValidMain = False
@@ -489,7 +489,7 @@ Exit_IsValidChequeNumber:
                 End If
             End If
             'PAN Number is required
-            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.gVchGenericVoucher And TrnProcessType = TransProcessEnum.Add And Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
+            If CrDr = TransactionNatureEnum.Debit And VoucherType = VoucherTypesEnum.DebitVoucher And TrnProcessType = TransProcessEnum.Add And Accounts.BaseType <> BaseTypeEnum.GeneralLedgerAccount Then
                 If IsPANNoReqd = True Then
                     ' The threshold includes the limit itself. With a limit of 50000, an amount of
                     ' exactly 50000 needs a PAN. When IsPANNoReqd is True, a missing PAN is an

@@ -379,7 +379,7 @@ Partial Public Class uDailyTransactions
                     IsUtility = True
                 End If
             End If
-            If VoucherType = VoucherTypesEnum.DemandDraft Or VoucherType = VoucherTypesEnum.BCVoucher Or IsUtility Then
+            If VoucherType = VoucherTypesEnum.DemandDraft Or VoucherType = VoucherTypesEnum.PayOrder Or IsUtility Then
                 If (IsUtility Or TrnProcessType = TransProcessEnum.RealTransaction Or TrnProcessType = TransProcessEnum.Simulator Or (TrnProcessType = TransProcessEnum.Vouchers And (VoucherTakenFrom = ModuleTypesEnum.SBCA Or VoucherTakenFrom = ModuleTypesEnum.CACASA))) And PostOffLine = False Then
                     If RemitDetails Is Nothing Then
                         RemitDetails = New bTrnRemitDetails
@@ -401,7 +401,7 @@ Partial Public Class uDailyTransactions
                     End With
                 End If
             End If
-            If VoucherType = VoucherTypesEnum.BCVoucher Then
+            If VoucherType = VoucherTypesEnum.PayOrder Then
                 If PayOrderDetails Is Nothing Then
                     PayOrderDetails = New bPayOrderTransactions
                 End If
@@ -428,7 +428,7 @@ Partial Public Class uDailyTransactions
                             .PrintedStatus = 0
                             .CrDr = CrDr
 
-                            If VoucherType = VoucherTypesEnum.BCVoucher AndAlso RemitDetails.InstrumentNumber <> 0 Then
+                            If VoucherType = VoucherTypesEnum.PayOrder AndAlso RemitDetails.InstrumentNumber <> 0 Then
                                 .InstrumentNumber = RemitDetails.InstrumentNumber
                                 .alphaseries = RemitDetails.InstrumentAlpha
                                 .PrintedStatus = 1
@@ -440,7 +440,7 @@ Partial Public Class uDailyTransactions
                                 Exit Sub
                             End If
                         End With
-                        If VoucherType = VoucherTypesEnum.BCVoucher Then
+                        If VoucherType = VoucherTypesEnum.PayOrder Then
                             If TrnProcessType = TransProcessEnum.Vouchers Then
                                 GetRemitDetails(Nothing)
                                 With RemitDetails

@@ -268,12 +268,12 @@ BLNNODATA:
                 If mopttype = 1 Then
                     ' Each type also fixes the voucher type: drafts need Voucher and printstatus
                     ' 1, mail transfers need JV, and telegraphic transfers need GVoucher.
-                    mFltr = mFltr & " and f.subtrcode ='DD' and a.vouchertype =" & VoucherTypeEnum.Voucher & " and f.printstatus =1 "
+                    mFltr = mFltr & " and f.subtrcode ='DD' and a.vouchertype =" & VoucherTypesEnum.Voucher & " and f.printstatus =1 "
                     mRptMsg = "Draft Duplicate Register "
                 End If
                 If mopttype = 2 Then
 
-                    mFltr = mFltr & " and f.subtrcode ='MT' and a.vouchertype =" & VoucherTypeEnum.JournalVch
+                    mFltr = mFltr & " and f.subtrcode ='MT' and a.vouchertype =" & VoucherTypesEnum.JournalVoucher
 
 
                     mRptMsg = "Mail Transfer Duplicate Register "

@@ -51,7 +51,7 @@ Partial Public Class ClsReportHO
                 ' Doubling single quotes keeps the currency code inside its SQL literal.
                 CurrSql = " and UPPER(A.Currencycode) = '" & Curr.ToUpper.Replace("'", "''") & "' "
             End If
-            CurrSql = CurrSql & " and t.actype <> 1 and t.actype <> 2 and t.vouchertype <> " & VoucherTypeEnum.JournalCredit & " "
+            CurrSql = CurrSql & " and t.actype <> 1 and t.actype <> 2 and t.vouchertype <> " & VoucherTypesEnum.JournalVoucherCredit & " "
             ' The "is not null" matters: NOT IN against a subquery that yields a null matches no
             ' rows, which would empty the report.
             CurrSql = CurrSql & " and t.AcNo not in (select tellerglacno from CashierAccounts where tellerglacno is not null) "
@@ -86,10 +86,10 @@ Partial Public Class ClsReportHO
                     CurrSql = CurrSql & " and t.ChequeNumber > 0"
                     CRDR = 2
                 Case 5
-                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypeEnum.TransferCredit
+                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypesEnum.TransferCredit
                     CRDR = 2
                 Case 6
-                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypeEnum.TransferDebit
+                    CurrSql = CurrSql & " and t.VoucherType = " & VoucherTypesEnum.TransferDebit
                     CRDR = 1
             End Select
 

@@ -68,7 +68,7 @@ Partial Public Class ClsReport2
 
             Select Case mOptType
                 Case 1
-                    StrTrans = StrTrans & " and UPPER(b.subtrcode) ='DD' and a.vouchertype =" & VoucherTypeEnum.Draft
+                    StrTrans = StrTrans & " and UPPER(b.subtrcode) ='DD' and a.vouchertype =" & VoucherTypesEnum.DemandDraft
                     ' The printstatus filter applies only to drafts. It is added to the issued and
                     ' duplicate queries, but not to the failed or cancelled ones.
                     brCode = " and b.printstatus =1 "

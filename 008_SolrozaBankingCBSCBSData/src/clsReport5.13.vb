@@ -106,7 +106,7 @@ Partial Public Class clsReport5
                                         " users op,users sp, transactiontype e,trnremitdetails b " & _
                                         " Where p.branchcode = d.branchcode And p.Auto = d.Auto And p.TrnDate = d.TrnDate  And p.acno = d.acno And p.operator = op.Code " & _
                                         " and p.supervisor=sp.code  and d.type = e.code and p.auto = b.auto  and p.trndate =b.trndate and p.branchcode = b.branchcode  and p.acno = b.acno  and d.authorised=1 and" & _
-                                        " d.vouchertype =" & VoucherTypeEnum.ContraVoucher & " and p.printedstatus =1 and b.subtrcode ='BC' " & _
+                                        " d.vouchertype =" & VoucherTypesEnum.ContraVoucher & " and p.printedstatus =1 and b.subtrcode ='BC' " & _
                                         " and p.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                                         strBranchFilter & strCriteria & strFilter)
                     End If
@@ -121,7 +121,7 @@ Partial Public Class clsReport5
                                         " users op,users sp, transactiontype e,trnremitdetails b " & _
                                         " Where p.branchcode = d.branchcode And p.Auto = d.Auto And p.TrnDate = d.TrnDate  And p.acno = d.acno And p.operator = op.Code " & _
                                         " and p.supervisor=sp.code  and d.type = e.code and p.auto = b.auto  and p.trndate =b.trndate and p.branchcode = b.branchcode  and p.acno = b.acno  and d.authorised=1 and" & _
-                                        " d.vouchertype =" & VoucherTypeEnum.ContraVoucher & " and p.printedstatus =1 and b.subtrcode ='BC' " & _
+                                        " d.vouchertype =" & VoucherTypesEnum.ContraVoucher & " and p.printedstatus =1 and b.subtrcode ='BC' " & _
                                         " and p.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                                         strBranchFilter & strCriteria & strFilter)
                     End If
@@ -201,7 +201,7 @@ Partial Public Class clsReport5
                                         " and p.branchcode =c.branchcode and p.instrumentnumber =c.instrumentnumber " & _
                                         " and p.trndate = c.instrumentdate and subtrcode ='BC'  And c.operator = op.Code " & _
                                         " and c.supervisor=sp.code  and d.type = e.code  and p.printedstatus =1 and p.status =8 and " & _
-                                        "c.isduplicateauthorised =1  and d.authorised=1 and d.vouchertype =" & VoucherTypeEnum.ContraVoucher & _
+                                        "c.isduplicateauthorised =1  and d.authorised=1 and d.vouchertype =" & VoucherTypesEnum.ContraVoucher & _
                                         " and p.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                                         strBranchFilter & strCriteria & strFilter)
                     End If
@@ -217,7 +217,7 @@ Partial Public Class clsReport5
                                         " and p.branchcode =c.branchcode and p.instrumentnumber =c.instrumentnumber " & _
                                         " and p.trndate = c.instrumentdate and subtrcode ='BC'  And c.operator = op.Code " & _
                                         " and c.supervisor=sp.code  and d.type = e.code  and p.printedstatus =1 and p.status =8 and " & _
-                                        "c.isduplicateauthorised =1  and d.authorised=1 and d.vouchertype =" & VoucherTypeEnum.ContraVoucher & _
+                                        "c.isduplicateauthorised =1  and d.authorised=1 and d.vouchertype =" & VoucherTypesEnum.ContraVoucher & _
                                         " and p.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                                         strBranchFilter & strCriteria & strFilter)
                     End If
@@ -282,7 +282,7 @@ Partial Public Class clsReport5
                         " Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                         " and po.paymentdate  is not null  and po.status =" & TranStatusEnum.Cleared & _
                         " and  " & GetIsNullForSQL() & "(dt.status,0) =0 and dt.authorised =1 " & _
-                        " and dt.vouchertype =" & VoucherTypeEnum.ContraVoucher & strBranchFilter & strCriteria & strFilter)
+                        " and dt.vouchertype =" & VoucherTypesEnum.ContraVoucher & strBranchFilter & strCriteria & strFilter)
                     End If
                     
 
@@ -304,7 +304,7 @@ Partial Public Class clsReport5
                         " Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                         " and po.paymentdate  is not null  and po.status =" & TranStatusEnum.Cleared & _
                         " and   " & GetIsNullForSQL() & "(dt.status,0) =0 and dt.authorised =1 " & _
-                        " and dt.vouchertype =" & VoucherTypeEnum.ContraVoucher & strBranchFilter & strCriteria & strFilter)
+                        " and dt.vouchertype =" & VoucherTypesEnum.ContraVoucher & strBranchFilter & strCriteria & strFilter)
                     End If
                     stSql.Append(" order by branchcode,instrumentnumber")
                     dtReport = OpenDataTable(stSql.ToString, "", True)
@@ -366,7 +366,7 @@ Partial Public Class clsReport5
                               " and a.branchcode =c.branchcode and a.instrumentnumber =c.instrumentnumber and a.trndate = c.issuedate " & _
                               " and h.subtrcode ='BC' and c.ddmttt='BC' " & _
                               " and a.status = " & TranStatusEnum.Pending & " and  " & GetIsNullForSQL() & "(b.status,0) =0  and b.authorised =1" & _
-                              " and b.vouchertype =" & VoucherTypeEnum.ContraVoucher & " and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
+                              " and b.vouchertype =" & VoucherTypesEnum.ContraVoucher & " and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                               strBranchFilter & strCriteria & strFilter)
                     End If
                     If (CDate(mvarStDate) <> mWorkingDate) And CDate(mvarEnDate) = mWorkingDate Then
@@ -382,7 +382,7 @@ Partial Public Class clsReport5
                               " and a.branchcode =c.branchcode and a.instrumentnumber =c.instrumentnumber and a.trndate = c.issuedate " & _
                               " and h.subtrcode ='BC' and c.ddmttt='BC' " & _
                               " and a.status = " & TranStatusEnum.Pending & " and  " & GetIsNullForSQL() & "(b.status,0) =0  and b.authorised =1" & _
-                              " and b.vouchertype =" & VoucherTypeEnum.ContraVoucher & " and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
+                              " and b.vouchertype =" & VoucherTypesEnum.ContraVoucher & " and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & _
                               strBranchFilter & strCriteria & strFilter)
                     End If
 

@@ -158,7 +158,7 @@ Partial Public Class dBranchDayEnd
                        " and (d.crdr in (1,4) or (d.crdr in (3,6) and vouchertakenfrom=13 and" & _
                        " (d.transactioncode <> d.branchcode or d.currencycode <> a.currencycode))) " & _
                        " and d.authorised=1 and nvl(d.status,0)=0" & _
-                       " and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & _
+                       " and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & _
                        " and (d.supervisor is null or d.supervisor = 0)"
                 ' Filters on transactioncode rather than branchcode, so vouchers are counted
                 ' against the branch where they were entered.
@@ -172,7 +172,7 @@ Partial Public Class dBranchDayEnd
                     " and (d.crdr in (1,4) or (d.crdr in (3,6) and vouchertakenfrom=13 and" & _
                     " (d.transactioncode <> d.branchcode or d.currencycode <> a.currencycode)))" & _
                     " and d.authorised=1 and IsNull(d.status,0)=0" & _
-                    " and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & _
+                    " and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & _
                     " and (d.supervisor is null or d.supervisor = 0)"
                 sQuery = sQuery & "  and d.transactioncode =" & BranchID
             End If
@@ -444,32 +444,32 @@ Partial Public Class dBranchDayEnd
                 mQuery = "select ab.currencycode,ab.crvch,ab.cramt,ab.dramt,ab.drvch," & _
                          "ab.crvch+ab.drvch as crdrvch,(cramt-dramt) as crdrdiffamt from " & _
                          "(select a.currencycode,(select nvl(count(d.amount),0) from dailytransactions d,accounts a1 " & _
-                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                          "d.status = 0 and d.type > 0 and d.type < 26 and d.amount<>0 and " & _
                          " d.authorised=1 " & sBrach & ")  as crvch,(select nvl(sum(d.amount),0) from dailytransactions d,accounts a1 " & _
-                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                          "nvl(d.status,0)=0 and d.Type > 0 And d.Type < 26 and d.amount<>0 and d.authorised=1 " & _
                          sBrach & ") as cramt,(select nvl(count(d.amount),0) from dailytransactions d,accounts a1 " & _
-                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                          "d.status = 0 and d.type > 0 and d.type < 26 and d.amount<>0 and " & _
                          " d.authorised=1 " & sBrach & ")  as drvch,(select nvl(sum(d.amount),0) from dailytransactions d,accounts a1 " & _
-                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                         "where d.acno=a1.acno and d.actype=a1.actype and UPPER(a1.currencycode)=UPPER(a.currencycode) and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                          "nvl(d.status,0)=0 and d.Type > 0 And d.Type < 26 and d.amount<>0 and d.authorised=1 " & _
                          sBrach & ") as dramt,0 as crdrtotalv,0.2525 as crdrtotalamt from accounttype a group by currencycode)ab"
             Else
                 mQuery = "select ab.currencycode,ab.crvch,ab.cramt,ab.dramt,ab.drvch," & _
                         "ab.crvch+ab.drvch as crdrvch,(cramt-dramt) as crdrdiffamt from " & _
                         "(select a.currencycode,(select isnull(count(d.amount),0) from dailytransactions d,accounts a1 " & _
-                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                         "d.status = 0 and d.type > 0 and d.type < 26 and d.amount<>0 and " & _
                         " d.authorised=1 " & sBrach & ")  as crvch,(select isnull(sum(d.amount),0) from dailytransactions d,accounts a1 " & _
-                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (1,2,3) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                         "IsNull(d.status,0)=0 and d.Type > 0 And d.Type < 26 and d.amount<>0 and d.authorised=1 " & _
                         sBrach & ") as cramt,(select isnull(count(d.amount),0) from dailytransactions d,accounts a1 " & _
-                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                         "d.status = 0 and d.type > 0 and d.type < 26 and d.amount<>0 and " & _
                         " d.authorised=1 " & sBrach & ")  as drvch,(select isnull(sum(d.amount),0) from dailytransactions d,accounts a1 " & _
-                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and " & _
+                        "where d.acno=a1.acno and d.actype=a1.actype and a1.currencycode=a.currencycode and d.crdr in (4,5,6) and d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and " & _
                         "IsNull(d.status,0)=0 and d.Type > 0 And d.Type < 26 and d.amount<>0 and d.authorised=1 " & _
                         sBrach & ") as dramt, 0 as crdrtotalv,0.2525 as crdrtotalamt from accounttype a group by currencycode)ab"
             End If
@@ -489,7 +489,7 @@ Partial Public Class dBranchDayEnd
                 mQuery = "select 1 as ind,c.code as curr,nvl((select nvl(a2.openingbalance,0) from " & _
                          "accounttype a1,accounts a2 where a1.code=1 and UPPER(a1.currencycode)=UPPER(c.code) and a1.glaccountnumber=a2.acno" & _
                          sBrach1 & "),0) opcash,(select nvl(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
-                         "Where d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
+                         "Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
                          "And d.Status = 0 and d.type>0 and d.type<26 and nvl(d.fritransindicator,0)<1 and UPPER(a.currencycode)=UPPER(c.code) " & _
                          sBrach & ") crdrcash,(select nvl(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
                          "Where d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 2 And d.Authorised = 1 " & _
@@ -503,7 +503,7 @@ Partial Public Class dBranchDayEnd
                 ' count and order. The names come from the first half.
                 mQuery = mQuery & " UNION ALL "
                 mQuery = mQuery & "select 2 as ind,c.code as curr,0 as opcash,(select nvl(sum(d.amount),0) as " & _
-                "amount from dailytransactions d,accounts a Where d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
+                "amount from dailytransactions d,accounts a Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
                 "d.CrDr = 4 And d.Authorised = 1 And d.Status = 0 and d.type>0 and d.type<26 and nvl(d.fritransindicator,0)<1 and UPPER(a.currencycode)=UPPER(c.code) " & sBrach & " ) crdrcash , " & _
                 "(select nvl(sum(d.amount),0) as amount from dailytransactions d,accounts a Where d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
                 "d.CrDr = 5 And d.Authorised = 1 And d.Status = 0 and d.type>0 and d.type<26 and nvl(d.fritransindicator,0)<1 and UPPER(a.currencycode)=UPPER(c.code) " & sBrach & " ) crdrclrg, " & _
@@ -520,7 +520,7 @@ Partial Public Class dBranchDayEnd
                 mQuery = "select 1 as ind,c.code as curr, opcash=isnull((select isnull(a2.openingbalance,0) from " & _
                          "accounttype a1,accounts a2 where a1.code=1 and a1.currencycode=c.code and a1.glaccountnumber=a2.acno" & _
                          sBrach1 & "),0), crdrcash=(select isnull(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
-                         "Where d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
+                         "Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
                          "And d.Status = 0 and d.type>0 and d.type<26 and isnull(d.fritransindicator,0)<1 and a.currencycode=c.code " & _
                          sBrach & "), crdrclrg=(select isnull(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
                          "Where d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 2 And d.Authorised = 1 " & _
@@ -532,7 +532,7 @@ Partial Public Class dBranchDayEnd
                 mQuery = mQuery & " from currency c "
                 mQuery = mQuery & " UNION ALL "
                 mQuery = mQuery & "select 2 as ind,c.code as curr, 0 as opcash, crdrcash=(select isnull(sum(d.amount),0) as " & _
-                "amount from dailytransactions d,accounts a Where d.vouchertype<>" & Enums.EnumClass.VchType.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
+                "amount from dailytransactions d,accounts a Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
                 "d.CrDr = 4 And d.Authorised = 1 And d.Status = 0 and d.type>0 and d.type<26 and isnull(d.fritransindicator,0)<1 and a.currencycode=c.code " & sBrach & " ), " & _
                 "crdrclrg=(select isnull(sum(d.amount),0) as amount from dailytransactions d,accounts a Where d.AcNo = a.AcNo And d.AcType = a.AcType And " & _
                 "d.CrDr = 5 And d.Authorised = 1 And d.Status = 0 and d.type>0 and d.type<26 and isnull(d.fritransindicator,0)<1 and a.currencycode=c.code " & sBrach & " ), " & _

@@ -114,7 +114,7 @@ Partial Public Class dClearingTransactions
                 End If
             End If
 
-            sqlStr = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType = " & ClearingVchrTypeEnum.LoanPrecloser & " And  BranchCode=" & BranchID & " And TrnDate='" & CDate(vrClgDate).ToString(SQLDATEFORMAT(False)) & "' and FDBookingAuto > 0 " & sqlWhere
+            sqlStr = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType = " & VoucherTypesEnum.vLoanPreclosing & " And  BranchCode=" & BranchID & " And TrnDate='" & CDate(vrClgDate).ToString(SQLDATEFORMAT(False)) & "' and FDBookingAuto > 0 " & sqlWhere
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception
@@ -140,7 +140,7 @@ Partial Public Class dClearingTransactions
                 End If
             End If
 
-            sqlStr = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType = " & ClearingVchrTypeEnum.LoanSubsidy & " And  BranchCode=" & BranchID & " And TrnDate='" & CDate(vrClgDate).ToString(SQLDATEFORMAT(False)) & "' and FDBookingAuto > 0 " & sqlWhere
+            sqlStr = dbHelper.GetSelectQuery(TableName) & " Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType = " & VoucherTypesEnum.LoanSubsidy & " And  BranchCode=" & BranchID & " And TrnDate='" & CDate(vrClgDate).ToString(SQLDATEFORMAT(False)) & "' and FDBookingAuto > 0 " & sqlWhere
             Return OpenDataTable(sqlStr, TableName, True)
 
         Catch ex As Exception

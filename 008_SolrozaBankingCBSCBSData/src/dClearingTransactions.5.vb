@@ -27,7 +27,7 @@ Partial Public Class dClearingTransactions
                     " and lotdate is null and trndate='" & vrTrnDate & "'" & " and locktrn=0 "
 
                 If intClgTp = 6 Then
-                    sSQL += " and returnindicator=1 and vouchertype=" & EnumClass.VoucherTypeEnum.ClearingVoucher & " and vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer
+                    sSQL += " and returnindicator=1 and vouchertype=" & EnumClass.VoucherTypesEnum.ClearingVoucher & " and vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer
                 Else
                     sSQL += " and (returnindicator=0 or returnindicator is null)"
                 End If
@@ -45,7 +45,7 @@ Partial Public Class dClearingTransactions
                 End If
 
                 If intClgTp = 6 Then
-                    sSQL += " and returnindicator=1 and vouchertype=" & EnumClass.VoucherTypeEnum.ClearingVoucher & " and vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer
+                    sSQL += " and returnindicator=1 and vouchertype=" & EnumClass.VoucherTypesEnum.ClearingVoucher & " and vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer
                 Else
                     sSQL += " and (returnindicator = 0 or returnindicator is null)"
                 End If
@@ -217,7 +217,7 @@ Partial Public Class dClearingTransactions
                           " and c.trndate='" & GetDateStringForSQL(CDate(vrClgDate), False) & "'")
 
             If intClgTp = 6 Then
-                sSQL.Append(" and c.returnindicator=1 and c.vouchertype=" & EnumClass.VoucherTypeEnum.ClearingVoucher & " and c.vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer)
+                sSQL.Append(" and c.returnindicator=1 and c.vouchertype=" & EnumClass.VoucherTypesEnum.ClearingVoucher & " and c.vouchertakenfrom=" & EnumClass.VoucherTakenFromEnum.Customer)
             Else
                 sSQL.Append(" and (c.returnindicator=0 or c.returnindicator is null)")
             End If

@@ -115,7 +115,7 @@ Partial Public Class dClearingTransactions
             End If
             ' The count uses exactly the filter of the subquery below, so an update runs only when
             ' the subquery can return rows.
-            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            sSql = "Select Count(*) From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.UtilityPayment & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
             dt = OpenDataTable(sSql, TableName, True)
             If IsNothing(dt) Then Exit Try
             ' Count(*) always yields exactly one row, so Rows(0) exists.
@@ -127,7 +127,7 @@ Partial Public Class dClearingTransactions
             sSql = ""
             ' The filter matches clearing rows on their own Auto, but the value returned is
             ' ValueAuto. ValueAuto is what is compared with TrnUtility.Auto.
-            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.Utility & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
+            strAuto = "Select ValueAuto As GAuto From ClearingTransactions Where " & GetIsNullForSQL() & "(Status,0)=2 And Authorised=1 And (LockTrn=0 Or LockTrn Is Null) And (CreditMultiIndicator=0 Or CreditMultiIndicator Is Null) And LotNo>0 And VoucherType=" & VoucherTypesEnum.UtilityPayment & " And " & " BranchCode=" & BranchID & " And TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & strFilter
 
             If IsNothing(vrAutoNos) = False Then
                 ' A non-null but blank vrAutoNos falls to the per-database forms below, the same

@@ -37,24 +37,24 @@ Partial Public Class dDailytransactions
                     strSQL = "update dailytransactions set status = 1, authorised = " & _
                  "1, rejectcode = " & iRejectCode & ", supervisor = " & iSupervisor & ", authorisationnode = " & iAuthoNode & ", authorisationtime = getdate()  " & _
                  " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & " and crdr in (3,6) and status = 0 and authorised = 0 " & _
-                 " and (type < 26 or (type = 45 and vouchertype = " & FDVoucherTypeEnum.Locker & "))"
+                 " and (type < 26 or (type = 45 and vouchertype = " & VoucherTypesEnum.Locker & "))"
                 Else
                     strSQL = "update dailytransactions set status = 1, authorised = " & _
                  "1, rejectcode = " & iRejectCode & ", supervisor = operator, authorisationnode = " & iAuthoNode & ", authorisationtime = getdate()  " & _
                  " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & " and crdr in (3,6) and status = 0 and authorised = 0" & _
-                 " and (type < 26 or (type = 45 and vouchertype = " & FDVoucherTypeEnum.Locker & "))"
+                 " and (type < 26 or (type = 45 and vouchertype = " & VoucherTypesEnum.Locker & "))"
                 End If
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 If iSupervisor > 0 Then
                     strSQL = "update dailytransactions set status = 1, authorised = " & _
                  "1, rejectcode = " & iRejectCode & ", supervisor = " & iSupervisor & ", authorisationnode = " & iAuthoNode & ", authorisationtime = SysDate  " & _
                  " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & " and crdr in (3,6) and status = 0 and authorised = 0" & _
-                 " and (type < 26 or (type = 45 and vouchertype = " & FDVoucherTypeEnum.Locker & "))"
+                 " and (type < 26 or (type = 45 and vouchertype = " & VoucherTypesEnum.Locker & "))"
                 Else
                     strSQL = "update dailytransactions set status = 1, authorised = " & _
                  "1, rejectcode = " & iRejectCode & ", supervisor = operator, authorisationnode = " & iAuthoNode & ", authorisationtime = SysDate  " & _
                  " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & " and crdr in (3,6) and status = 0 and authorised = 0" & _
-                 " and (type < 26 or (type = 45 and vouchertype = " & FDVoucherTypeEnum.Locker & "))"
+                 " and (type < 26 or (type = 45 and vouchertype = " & VoucherTypesEnum.Locker & "))"
                 End If
             End If
             ' This executes whichever dailytransactions update was built for the database
@@ -89,9 +89,9 @@ Partial Public Class dDailytransactions
         Dim strSQL As String
         Try
             strSQL = dbHelper.GetSelectQuery("dailytransactions") & " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & _
-              " and status = 0 and authorised = 0 and type < 26 and vouchertype in (" & FDVoucherTypeEnum.FDAdvance & ", " & FDVoucherTypeEnum.FDClosure & ", " & _
+              " and status = 0 and authorised = 0 and type < 26 and vouchertype in (" & FDVoucherTypeEnum.FDAdvance & ", " & VoucherTypesEnum.FixedDepositClosure & ", " & _
               81 & ", " & FDVoucherTypeEnum.FDExchange & ", " & FDVoucherTypeEnum.FDDeposit & ", " & FDVoucherTypeEnum.FDMatureClosure & ", " & _
-              FDVoucherTypeEnum.FDPreMatureClosure & ", " & FDVoucherTypeEnum.FDRenewal & ", " & FDVoucherTypeEnum.FDNomination & "," & _
+              FDVoucherTypeEnum.FDPreMatureClosure & ", " & VoucherTypesEnum.FixedDepositRenewal & ", " & FDVoucherTypeEnum.FDNomination & "," & _
               FDVoucherTypeEnum.FDSplit & "," & FDVoucherTypeEnum.FDOrdinaryPre & "," & FDVoucherTypeEnum.FDFinYearClosure & "," & FDVoucherTypeEnum.JointActChange & ")"
             ' The second half picks up rows this branch entered (transactioncode) against
             ' another branch's accounts that are already authorised = 1 but still status 0.
@@ -100,9 +100,9 @@ Partial Public Class dDailytransactions
             strSQL = strSQL & " union all  " & _
                 dbHelper.GetSelectQuery("dailytransactions") & " where transactioncode = " & iBranchCode & _
                 " and transactioncode <> branchcode and scrollid = " & iBatchID & _
-                " and status = 0 and authorised = 1 and status =0  and type < 26 and vouchertype in (" & FDVoucherTypeEnum.FDAdvance & ", " & FDVoucherTypeEnum.FDClosure & ", " & _
+                " and status = 0 and authorised = 1 and status =0  and type < 26 and vouchertype in (" & FDVoucherTypeEnum.FDAdvance & ", " & VoucherTypesEnum.FixedDepositClosure & ", " & _
               81 & ", " & FDVoucherTypeEnum.FDExchange & ", " & FDVoucherTypeEnum.FDDeposit & ", " & FDVoucherTypeEnum.FDMatureClosure & ", " & _
-              FDVoucherTypeEnum.FDPreMatureClosure & ", " & FDVoucherTypeEnum.FDRenewal & ", " & FDVoucherTypeEnum.FDNomination & "," & _
+              FDVoucherTypeEnum.FDPreMatureClosure & ", " & VoucherTypesEnum.FixedDepositRenewal & ", " & FDVoucherTypeEnum.FDNomination & "," & _
               FDVoucherTypeEnum.FDSplit & "," & FDVoucherTypeEnum.FDOrdinaryPre & "," & FDVoucherTypeEnum.FDFinYearClosure & "," & FDVoucherTypeEnum.JointActChange & ")"
 
             Return OpenDataTable(strSQL, TableName, True)
@@ -234,7 +234,7 @@ L_Return:
                         strSQL &= "left outer join TrnSPL SPL on d.branchcode = SPL.branchcode and d.trndate = SPL.trndate and d.scrollid = SPL.scrollid and isnull(SPL.MOFDiffAmt,0) > 0 " & _
                                         "and SPL.TrnNo in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.authorised=0 and isnull(ds.status,0)=0)  " & _
                                         "left outer join TrnLocker TL on d.branchcode = TL.branchcode and d.trndate = TL.trndate and isnull(TL.PenalAmount,0) > 0 " & _
-                                         "and TL.Auto in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype=" & FDVoucherTypeEnum.Locker & " and ds.authorised=0 and isnull(ds.status,0)=0) " & _
+                                         "and TL.Auto in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype=" & VoucherTypesEnum.Locker & " and ds.authorised=0 and isnull(ds.status,0)=0) " & _
                                         " left outer join trnutility tu on d.branchcode=tu.branchcode and d.trndate =tu.trndate and d.auto =tu.auto and tu.auto in(select auto from dailytransactions ds where " & _
                                 "ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype= 9 and ds.authorised=0 " & _
                                 "and isnull(ds.status,0)=0) " & _
@@ -255,7 +255,7 @@ L_Return:
                         strSQL &= "left outer join TrnSPL SPL on d.branchcode = SPL.branchcode and d.trndate = SPL.trndate and d.scrollid = SPL.scrollid and nvl(SPL.MOFDiffAmt,0) > 0 " & _
                                          "and SPL.TrnNo in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.authorised=0 and nvl(ds.status,0)=0)  " & _
                                          "left outer join TrnLocker TL on d.branchcode = TL.branchcode and d.trndate = TL.trndate and nvl(TL.PenalAmount,0) > 0 " & _
-                                         "and TL.Auto in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype=" & FDVoucherTypeEnum.Locker & " and ds.authorised=0 and nvl(ds.status,0)=0)  " & _
+                                         "and TL.Auto in (select auto from dailytransactions ds where ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype=" & VoucherTypesEnum.Locker & " and ds.authorised=0 and nvl(ds.status,0)=0)  " & _
                                          "left outer join trnutility tu on d.branchcode=tu.branchcode and d.trndate =tu.trndate  and d.auto =tu.auto and  tu.auto in(select auto from dailytransactions ds where " & _
                                 "ds.branchcode=d.branchcode and ds.scrollid=d.scrollid and ds.scrollid=d.scrollid and (ds.crdr=3 or ds.crdr=6) and ds.vouchertype= 9 and ds.authorised=0 " & _
                                 "and nvl(ds.status,0)=0) " & _

@@ -105,7 +105,7 @@ Partial Public Class dDailytransactions
             ' Unlike GetRSForRemittanceFromTransferBatch, only DepositTransferToVoucher and
             ' TransferFromVoucher rows are read.
             s = " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & " and status = 0 and authorised = 0 and type < 26" _
-            & " and vouchertype in (" & VoucherTypesEnum.DepositTransferToVoucher & ", " & VoucherTypesEnum.TransferFromVoucher & ")"
+            & " and vouchertype in (" & VoucherTypesEnum.DepositTransferToVoucher & ", " & VoucherTypesEnum.WithdrawalTransferFromVoucher & ")"
             sSql = dbHelper.GetSelectQuery("dailytransactions") & s
             Return OpenDataTable(sSql, TableName, True)
         Catch err As Exception

@@ -251,7 +251,7 @@ Partial Public Class dDailytransactions
 			' set.
 			strQuery = GetSelectQuery("dailytransactions") & _
                 " where branchcode = " & iBranchCode & " and scrollid = " & iBatchID & _
-                " and status = 0 and authorised = 0 and (vouchertype=" & VoucherTypesEnum.vDDIsuue & " or vouchertype=" & VoucherTypesEnum.vreversalDDissue & " or vouchertype=" & VoucherTypesEnum.vIBIT & ") "
+                " and status = 0 and authorised = 0 and (vouchertype=" & VoucherTypesEnum.vDDIsuue & " or vouchertype=" & VoucherTypesEnum.vreversalDDissue & " or vouchertype=" & VoucherTypesEnum.InterBranch & ") "
 			
 			GetRsForIBIT_TransferBatch = OpenDataTable(strQuery, TableName)
 			

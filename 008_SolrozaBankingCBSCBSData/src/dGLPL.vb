@@ -1693,7 +1693,7 @@ ExitProcedure:
                         " clbal, case when crdr<4 then amount else 0 end credit,case when crdr>3 then amount else 0 end debit,nvl(a.openingbalance,0) balance,a.basetype as basetype," & _
                         " a.currencycode,at.alphacode,at.code as atype,'' as Emailid,d.ValueDate,br.alphacode as bralpha from dailytransactions d,accounts a,accounttype at,branchmaster br where d.branchcode=br.code and" & _
                         " a.actype=at.code and a.currencycode=at.currencycode and d.acno=a.acno and d.authorised=1 and nvl(d.status,0)=0" & _
-                        " and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & VoucherTypesEnum.pwdCashTrn
+                        " and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & VoucherTypesEnum.VchType_ContraCash
 
                     ' Any pCloseInd other than 0 also takes closed accounts, those with status
                     ' 9.
@@ -1716,7 +1716,7 @@ ExitProcedure:
                          " credit=case when crdr<4 then amount else 0 end,debit=case when crdr>3 then amount else 0 end,balance=isnull(a.openingbalance,0),a.basetype as basetype," & _
                          " a.currencycode,at.alphacode,at.code as atype,'' as Emailid,d.ValueDate,br.alphacode as bralpha into " & ledgerTableName & " from dailytransactions d,accounts a,accounttype at,branchmaster br where d.branchcode=br.code and" & _
                          " a.actype=at.code and a.currencycode=at.currencycode and d.acno=a.acno and d.authorised=1 and IsNull(d.status,0)=0" & _
-                         " and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & VoucherTypesEnum.pwdCashTrn
+                         " and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc & " and d.vouchertype<>" & VoucherTypesEnum.VchType_ContraCash
 
                     If pCloseInd = 0 Then
                         sqlstrTrn &= " and IsNull(a.status,0)<>9"       ' Processing Only Live Accounts
@@ -1745,7 +1745,7 @@ ExitProcedure:
 
                         sqlstr &= " from monthlytransactions m,accounts a,accounttype at,branchmaster br where m.branchcode=br.code and " & _
                                   " a.actype=at.code and a.currencycode=at.currencycode and m.acno=a.acno and m.authorised=1" & _
-                                  " and nvl(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.pwdCashTrn & _
+                                  " and nvl(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.VchType_ContraCash & _
                                   " and m.trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "'"
 
                         If pCloseInd = 0 Then       ' Processing Only Live Accounts
@@ -1768,7 +1768,7 @@ ExitProcedure:
                         ' session tables, so the join below reads only the requested accounts
                         ' and dates.
                         sqlstr = "select * into " & tblName2 & " from MonthlyTrnView m" & _
-                                 " where m.authorised=1 and IsNull(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.pwdCashTrn & _
+                                 " where m.authorised=1 and IsNull(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.VchType_ContraCash & _
                                  " and m.trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "'"
                         ExecuteQuery(sqlstr)
 
@@ -1798,7 +1798,7 @@ ExitProcedure:
                                 " AND m.BranchCode = b.Branchcode" & _
                                 " OR m.Acno < 9999000000000) ,accounts a,accounttype at,branchmaster br where m.branchcode=br.code and " & _
                                 " a.actype=at.code and a.currencycode=at.currencycode and m.acno=a.acno and m.authorised=1" & _
-                                " and IsNull(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.pwdCashTrn & _
+                                " and IsNull(m.status,0)=0 and (m.type<27 or m.type is null) and m.acno between " & pFromAc & " and " & pToAc & " and m.vouchertype<>" & VoucherTypesEnum.VchType_ContraCash & _
                                 " and m.trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "'"
 
 

@@ -24,7 +24,7 @@ Partial Public Class dIntCalc
             ' This filter is built before any query because it is embedded in every turnover
             ' subquery below. For Bahrain it keeps account-closure vouchers out of turnover.
             If nBankNature = BankNatureEnum.Bahrain Then
-                strSqlTransactions.Append(" and VoucherType<>" & VoucherTypeEnum.AccountClosed)
+                strSqlTransactions.Append(" and VoucherType<>" & VoucherTypesEnum.AccountClosing)
             End If
             ' The three branches below repeat the same filters. A change to one filter must be
             ' made in each branch.

@@ -24,7 +24,7 @@ Public Class dTrnMultiplePayOrder
                                  "FROM DailyTransactions d ,CashierTransactions c " & _
                                  "WHERE  c.Auto = d.CashierAuto AND c.BranchCode=d.BranchCode " & _
                                  "AND d.CashierAuto <> 0 AND d.TrnDate=c.TrnDate AND d.BranchCode=" & pBranchCode & " AND d.CurrencyCode='" & _
-                                 pCurrencyCode.ToUpper.Replace("'", "''") & "' AND d.AcNo=" & pGlAcNo & " AND  d.CrDr=1 AND d.VoucherTakenFrom=13 AND d.VoucherType=" & EnumVoucherTypes.Cash & " AND c.Authorised=1 " & _
+                                 pCurrencyCode.ToUpper.Replace("'", "''") & "' AND d.AcNo=" & pGlAcNo & " AND  d.CrDr=1 AND d.VoucherTakenFrom=13 AND d.VoucherType=" & VoucherTypesEnum.CashVoucher & " AND c.Authorised=1 " & _
                                  " AND d.Authorised=1 " & _
                                  "AND (d.Status IS NULL OR d.Status=0) AND d.Auto NOT IN(SELECT Distinct DailyAuto FROM TrnMultiplePayOrders " & _
                                  "WHERE TrnDate=d.TrnDate AND BranchCode=d.BranchCode AND Status=0)"
