@@ -4778,8 +4778,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionPassRejectEnum
-        Pass
-        Reject
+        Pass = 1
+        Reject = 2
     End Enum
 
     Public Enum TransactionsEnum
