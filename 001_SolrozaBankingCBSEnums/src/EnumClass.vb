@@ -638,94 +638,6 @@ Public Class EnumClass
         LoanOnCompoundInterest
     End Enum
 
-    Public Enum BankingNatureType
-        Zonal
-        IndxDep
-        FinIncusion
-    End Enum
-
-    Public Enum BankNature
-        MicroFinance
-        Hospitals
-        HOUSING_FINANCE_COMPANY
-        RD_MUTUAL_BENEFIT_FUND
-        MELRETEC_STATE_COOPERATIVE_BANK_LTD
-        CooperativeBank
-        PCPBL
-        RRBL
-        LCBL
-        DCCBL
-        Kucbl
-        Fennorix
-        Plusgiro
-        LansaDex
-        OBTERO_Bank_Ltd
-        Multi_Entry
-        LORRETOR_Bank
-        LORVIRA_Bank
-        AXIS_Bank
-        PublicSectorBank
-        AndhraUttarPrdeshRURALBANK
-        Federation
-        CreditSociety
-        Treasury
-        eSourceIndosuez
-        eSourceStandardChartered
-        eSourceHSBC
-        eSourceIDBI
-        NABARD
-        BankOfDhaka
-        GujaratStateCooPBank_Ltd
-        JKBank
-        UrbanCooperative
-        SB2
-        SB2LB
-        SB2CB
-        MICR
-        FenranixBank
-        BridafenBank
-        NBFC
-        Finacle
-        GSCO
-        GSCMFACT
-        MEGHALAYA
-        BMCB
-        NonProfit
-        NAMASTE
-        NUTFB
-        CFA
-        ZENTAVIA
-        JPSF
-        CRBank
-        WellarixBank
-        ModelDevelopmentBank
-        ImpericialBank
-        IIBF
-        ProMutual
-        VCBank
-        Society
-        InternetBanking
-        MICRO_FINANCE_PLUS
-        NomineesBank
-        SYNOROBank
-        ZALLETOKar
-        SCB
-        SCB1
-        NonScheduledBanks
-        CreditCoOperativeSociety
-        TalleVex
-        FennoMex
-        CyvaZa
-        CydeNex
-        Overseas
-        NonScheduledUCB
-        MCB
-        AP
-        Nationalised
-        ELockerRent
-        EBank
-    End Enum
-
     Public Enum BankNatureEnum
         BRISAREL
         DortezaCathlolic
@@ -858,7 +770,6 @@ Public Class EnumClass
         JAKA
         D_B
         SFB
-        OBTERO
         IXVIVEX
         ELLELIA
         ZENRONIX
@@ -980,6 +891,85 @@ Public Class EnumClass
         ID_BANK_PACKS
         SBBank
         CBIBankGroup
+        Hospitals
+        HOUSING_FINANCE_COMPANY
+        RD_MUTUAL_BENEFIT_FUND
+        MELRETEC_STATE_COOPERATIVE_BANK_LTD
+        PCPBL
+        RRBL
+        LCBL
+        DCCBL
+        Kucbl
+        Fennorix
+        Plusgiro
+        LansaDex
+        OBTERO_Bank_Ltd
+        Multi_Entry
+        LORRETOR_Bank
+        LORVIRA_Bank
+        AXIS_Bank
+        PublicSectorBank
+        AndhraUttarPrdeshRURALBANK
+        Federation
+        eSourceIndosuez
+        eSourceStandardChartered
+        eSourceHSBC
+        eSourceIDBI
+        BankOfDhaka
+        GujaratStateCooPBank_Ltd
+        JKBank
+        SB2
+        SB2LB
+        SB2CB
+        MICR
+        FenranixBank
+        BridafenBank
+        Finacle
+        GSCO
+        GSCMFACT
+        MEGHALAYA
+        BMCB
+        NonProfit
+        NAMASTE
+        NUTFB
+        CFA
+        ZENTAVIA
+        JPSF
+        CRBank
+        WellarixBank
+        ModelDevelopmentBank
+        ImpericialBank
+        IIBF
+        ProMutual
+        VCBank
+        Society
+        InternetBanking
+        MICRO_FINANCE_PLUS
+        NomineesBank
+        SYNOROBank
+        ZALLETOKar
+        SCB
+        SCB1
+        NonScheduledBanks
+        CreditCoOperativeSociety
+        TalleVex
+        FennoMex
+        CyvaZa
+        CydeNex
+        Overseas
+        MCB
+        AP
+        Nationalised
+        ELockerRent
+        EBank
+        Pune
+        Andra
+        Zonal
+        IndxDep
+        FinIncusion
+        JCB
+        SongyaBankingsystem
+        BankNatureCode
     End Enum
 
     Public Enum BankNatureLDB
@@ -996,18 +986,8 @@ Public Class EnumClass
         LDBThana
     End Enum
 
-    Public Enum BankNatureTypes
-        Pune
-        Andra
-    End Enum
-
     Public Enum BankProcessInEnum
         CBSInd2_11
-    End Enum
-
-    Public Enum BankSysNature
-        JCB
-        SongyaBankingsystem
     End Enum
 
     Public Enum BaseAccountTypeEnum
@@ -6901,10 +6881,6 @@ Public Class EnumClass
 
     Public Enum enumModId
         Occ
-    End Enum
-
-    Public Enum enumBankNatureCode
-        BankNatureCode
     End Enum
 
     Public Enum BillType

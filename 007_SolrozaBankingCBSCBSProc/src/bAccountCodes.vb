@@ -541,7 +541,7 @@ Partial Public Class bAccountCodes
                     ' The field is still logged as "SSI". Only the descriptive text says "SME",
                     ' and only for a microfinance bank.
                     pSSIorSME = "SSI"
-                    If GetBankNature() = BankNature.MicroFinance Then
+                    If GetBankNature() = BankNatureEnum.MicroFinance Then
                         pSSIorSME = "SME"
                     End If
                     objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "SSI", pSSI, "Old " & pSSIorSME & " Code : " & gStatisticsDescr(iEnumClass.spStatictics.SSI, pSSI), SSI, "New " & pSSIorSME & " Code : " & gStatisticsDescr(iEnumClass.spStatictics.SSI, SSI), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)

@@ -95,7 +95,7 @@ Partial Public Class bAccounts
                 If mvarProcessOver = 0 Then
                     mvarGeneralDetProccess = 1
                     'Both Joint and Intro check should not present
-                    If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
+                    If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
                         ' wbaseType is still 0 on this path, so the first branch always runs
                         ' here.
                         If wbaseType <> 11 Then
@@ -162,7 +162,7 @@ Partial Public Class bAccounts
             Dim bitReopen As Boolean = (iMode = AcAddEditEnum.Add)
 
             Dim lExecutionFlow As Integer
-            If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNature.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
+            If GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.Hospitals OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.HOUSING_FINANCE_COMPANY OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.RD_MUTUAL_BENEFIT_FUND OrElse GetBankNature() = Solroza.Banking.CBS.Enums.EnumClass.BankNatureEnum.MELRETEC_STATE_COOPERATIVE_BANK_LTD Then
                 lExecutionFlow = 1
             Else
                 lExecutionFlow = 0
@@ -776,7 +776,7 @@ NotEligibleForAOS:
                                 If objOltherAc.IsValidAccount Then
                                     ' A different customer number only produces a warning, and
                                     ' cooperative banks skip even that.
-                                    If (objOltherAc.CustomerNumber <> lgCustNo) And (GetBankNature() <> BankNature.CooperativeBank) Then
+                                    If (objOltherAc.CustomerNumber <> lgCustNo) And (GetBankNature() <> BankNatureEnum.CoOperativeBank) Then
                                         Me.OtherAcInterestWarning = Me.OtherAcInterestWarning & dblOtherAc & " - Customer No. different" & "|"
                                     End If
                                 Else

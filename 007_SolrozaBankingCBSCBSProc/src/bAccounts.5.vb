@@ -255,7 +255,7 @@ Partial Public Class bAccounts
 
                 ' For these bank natures only the guardian name comes from the guardian signature
                 ' record, while the guardian number still comes from the customer row.
-                If GetBankNature() = EnumClass.BankNature.PCPBL Or GetBankNature() = EnumClass.BankNature.RRBL Or GetBankNature() = EnumClass.BankNature.LCBL Or GetBankNature() = EnumClass.BankNature.DCCBL Then
+                If GetBankNature() = EnumClass.BankNatureEnum.PCPBL Or GetBankNature() = EnumClass.BankNatureEnum.RRBL Or GetBankNature() = EnumClass.BankNatureEnum.LCBL Or GetBankNature() = EnumClass.BankNatureEnum.DCCBL Then
 
                     objGuardianSignature = New bGuardianSignatures()
                     If objGuardianSignature.GetRecordByCustmerId(CustomerNumber) = True Then
@@ -301,7 +301,7 @@ Partial Public Class bAccounts
                     ' For these bank natures the guardian comes from the guardian signature
                     ' record, and the name and number are reset to empty and 0 when none exists.
                     ' Other banks read both from the customer row.
-                    If GetBankNature() = EnumClass.BankNature.PCPBL Or GetBankNature() = EnumClass.BankNature.RRBL Or GetBankNature() = EnumClass.BankNature.LCBL Or GetBankNature() = EnumClass.BankNature.DCCBL Then
+                    If GetBankNature() = EnumClass.BankNatureEnum.PCPBL Or GetBankNature() = EnumClass.BankNatureEnum.RRBL Or GetBankNature() = EnumClass.BankNatureEnum.LCBL Or GetBankNature() = EnumClass.BankNatureEnum.DCCBL Then
 
                         objGuardianSignature = New bGuardianSignatures()
                         If objGuardianSignature.GetRecordByCustmerId(mvarCustomerNumber) = True Then

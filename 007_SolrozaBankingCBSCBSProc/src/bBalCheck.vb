@@ -142,7 +142,7 @@ Public Class bBalCheck
                         With objAccts.AccountMaster
                             ' For this bank nature, with base type 5, InterestIndDr 2 and NPACode
                             ' above 0, accrued and penal interest are not subtracted.
-                            If GetBankNature() = BankNature.AP And objAccts.BaseType = 5 And objAccts.AccountMaster.InterestIndDr = 2 And objAccts.AccountMaster.NPACode > 0 Then
+                            If GetBankNature() = BankNatureEnum.AP And objAccts.BaseType = 5 And objAccts.AccountMaster.InterestIndDr = 2 And objAccts.AccountMaster.NPACode > 0 Then
                                 If bResult Then
                                     dOpeningBalance = IIf(IsDBNull(rsMain.Rows(0)("OpeningBalance")), 0, rsMain.Rows(0)("OpeningBalance"))
                                     .ClearBalance = dOpeningBalance + TotalCredits - TotalDebits - .PendingClg

@@ -200,7 +200,7 @@ ChqDateNotBlank:
                 If .IsValid Then
                     ' AndAlso binds tighter than OrElse, so this reads as a loan repayment, or a
                     ' Kucbl bank with a cash-credit account.
-                    If .VoucherType = EnumClass.VoucherTypesEnum.LoanRepayment OrElse GetBankNature() = EnumClass.BankNature.Kucbl AndAlso gBaseType(.AcNo) = EnumClass.BaseTypeEnum.CashCredit Then
+                    If .VoucherType = EnumClass.VoucherTypesEnum.LoanRepayment OrElse GetBankNature() = EnumClass.BankNatureEnum.Kucbl AndAlso gBaseType(.AcNo) = EnumClass.BaseTypeEnum.CashCredit Then
                         .Accounts.GetRecordAll(.AcNo, Nothing, 0, 0)
                         FillLoanInfoCommon(.Accounts.AccountType.GenerateInt7RecPayVch, .Accounts, .Amount, pWorkingDate, .Accounts.AccountType.ODIntOnDeposit)
                         ' The loan entry is written unauthorised as a user process, overriding
@@ -333,7 +333,7 @@ ChqDateNotBlank:
             ' The breakup split runs only when the account type's flag is Yes and either breakup
             ' is requested or the bank is Fennorix, Kucbl or Plusgiro. Otherwise the
             ' due-versus-received split is used.
-            If (mLoanRepayWithBreakup = 1 OrElse GetBankNature() = EnumClass.BankNature.Fennorix OrElse GetBankNature() = EnumClass.BankNature.Kucbl OrElse GetBankNature() = EnumClass.BankNature.Plusgiro) And bytGenerateRecPayvch = EnumClass.YesNoEnum.Yes Then
+            If (mLoanRepayWithBreakup = 1 OrElse GetBankNature() = EnumClass.BankNatureEnum.Fennorix OrElse GetBankNature() = EnumClass.BankNatureEnum.Kucbl OrElse GetBankNature() = EnumClass.BankNatureEnum.Plusgiro) And bytGenerateRecPayvch = EnumClass.YesNoEnum.Yes Then
                 ShowExtraLoanDtl(pobjAccounts, pAmount, pWorkingDate)
             Else
                 FillLoanInfo(pobjAccounts, pAmount)
@@ -401,7 +401,7 @@ ChqDateNotBlank:
                     ' When debit interest applies to the account (Yes or AsComputeObjAccIntSub)
                     ' and the bank is not LansaDex, the whole amount goes to principal and the
                     ' other heads are 0.
-                    If (pobjAccounts.AccountMaster.InterestIndDr = EnumClass.InterestApplicableEnum.Yes Or pobjAccounts.AccountMaster.InterestIndDr = EnumClass.InterestApplicableEnum.AsComputeObjAccIntSub) AndAlso GetBankNature() <> EnumClass.BankNature.LansaDex Then
+                    If (pobjAccounts.AccountMaster.InterestIndDr = EnumClass.InterestApplicableEnum.Yes Or pobjAccounts.AccountMaster.InterestIndDr = EnumClass.InterestApplicableEnum.AsComputeObjAccIntSub) AndAlso GetBankNature() <> EnumClass.BankNatureEnum.LansaDex Then
                         sngReceivableCharges = 0
                         sngReceivableInterest = 0
                         sngReceivablePenal = 0
@@ -509,7 +509,7 @@ ChqDateNotBlank:
                 decDueExtraInt = .AccountMaster.PenalInterestInd7 'extra Interest
                 decDueInt = .AccountMaster.InterestInd7 'interest
                 decDueRevInt = .AccountMaster.RevInterestInd7 'Reveresed Int
-                If GetBankNature() = EnumClass.BankNature.Fennorix Then
+                If GetBankNature() = EnumClass.BankNatureEnum.Fennorix Then
                     ' The loan rebate is a head only for Fennorix; for other banks it stays 0 and
                     ' takes nothing.
                     decDueLoanRebat = Val((.AccountMaster.BCIssueCharges) & "")
@@ -590,7 +590,7 @@ ChqDateNotBlank:
                 ' For Plusgiro, when no till-date interest was applied above, the values the
                 ' caller passed in decDueExtraCurrInt and decDueCurrInt are used. The next two
                 ' lines make those ByRef outputs equal the amounts split below.
-                If GetBankNature() = EnumClass.BankNature.Plusgiro Then
+                If GetBankNature() = EnumClass.BankNatureEnum.Plusgiro Then
                     decDueCurrExtraInt = decDueExtraCurrInt
                     decCurrInt = decDueCurrInt
                 End If

@@ -276,10 +276,10 @@ Partial Public Class bCashierTransactions
                                 .CrDr = iCBSEnums.EnumClass.TransactionNatureEnum.Debit
                             End If
                             'Posted Diractly for Multi Entry
-                            If GetBankNature() <> iCBSEnums.EnumClass.BankNature.OBTERO_Bank_Ltd AndAlso
-                               GetBankNature() <> iCBSEnums.EnumClass.BankNature.Multi_Entry AndAlso
-                               GetBankNature() <> iCBSEnums.EnumClass.BankNature.LORRETOR_Bank AndAlso
-                               GetBankNature() <> iCBSEnums.EnumClass.BankNature.LORVIRA_Bank Then
+                            If GetBankNature() <> iCBSEnums.EnumClass.BankNatureEnum.OBTERO_Bank_Ltd AndAlso
+                               GetBankNature() <> iCBSEnums.EnumClass.BankNatureEnum.Multi_Entry AndAlso
+                               GetBankNature() <> iCBSEnums.EnumClass.BankNatureEnum.LORRETOR_Bank AndAlso
+                               GetBankNature() <> iCBSEnums.EnumClass.BankNatureEnum.LORVIRA_Bank Then
                                 .Authorised = 0
                                 .AuthorisationNode = 0
                             End If
@@ -581,7 +581,7 @@ Partial Public Class bCashierTransactions
                 ' For this bank nature a reject marks the row as rejected, yet the row is still
                 ' flagged authorised, meaning acknowledged. The server-side update below then
                 ' applies the pass or reject to the transfer.
-                If (GetBankNature() = iCBSEnums.EnumClass.BankNature.AXIS_Bank) Then
+                If (GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.AXIS_Bank) Then
                     'Update Cashier Only authorisation flag for Ack
                     If OptionForAutho = (iCBSEnums.EnumClass.TransactionPassRejectEnum.Reject) Then
                         Me.Status = (Solroza.Banking.CBS.Enums.EnumClass.TransactionStatusEnum.Rejected)
@@ -600,10 +600,10 @@ Partial Public Class bCashierTransactions
                     Catch ex As Exception
 
                     End Try
-                ElseIf (GetBankNature() = iCBSEnums.EnumClass.BankNature.LORRETOR_Bank OrElse
-                         GetBankNature() = iCBSEnums.EnumClass.BankNature.LORVIRA_Bank OrElse
-                         GetBankNature() = iCBSEnums.EnumClass.BankNature.OBTERO_Bank_Ltd OrElse
-                         GetBankNature() = iCBSEnums.EnumClass.BankNature.Multi_Entry OrElse
+                ElseIf (GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORRETOR_Bank OrElse
+                         GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORVIRA_Bank OrElse
+                         GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.OBTERO_Bank_Ltd OrElse
+                         GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.Multi_Entry OrElse
                          TellerToTellerAckReq()) Then
                     ' For these natures, or when acknowledgement is required, all rows sharing the
                     ' scroll id are authorised together instead of only this row.
@@ -644,10 +644,10 @@ Partial Public Class bCashierTransactions
                     End If
                 ElseIf OptionForAutho = iCBSEnums.EnumClass.TransactionPassRejectEnum.Reject Then
                     'update amount for reverse means credit from Head cashier payment grid
-                    If (GetBankNature() = iCBSEnums.EnumClass.BankNature.OBTERO_Bank_Ltd _
-                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNature.Multi_Entry _
-                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNature.LORRETOR_Bank _
-                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNature.LORVIRA_Bank) Then
+                    If (GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.OBTERO_Bank_Ltd _
+                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.Multi_Entry _
+                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORRETOR_Bank _
+                OrElse GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORVIRA_Bank) Then
                         If objCashierTrn.GetRecordByScrollIdForTellertoTellerRev(Me.ScrollID) Then
                             objCashierTrn.blnFromTellerToTellerAckReject = True
                             objCashierTrn.CrDr = iCBSEnums.EnumClass.TransactionNatureEnum.CashDebit

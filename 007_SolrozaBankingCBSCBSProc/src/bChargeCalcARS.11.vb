@@ -356,7 +356,7 @@ Partial Public Class bChargeCalcARS
                                     lChgAmount = lBlkNo * IIf(IsDBNull(lSlabRow.Item("BlockCharge")) = True, 0, lSlabRow.Item("BlockCharge"))
                                 End If
                             Else
-                                If GetBankNature() = Enums.EnumClass.BankNature.PublicSectorBank And decAmount > 0 Then
+                                If GetBankNature() = Enums.EnumClass.BankNatureEnum.PublicSectorBank And decAmount > 0 Then
                                     ' Public sector banks apply the percentage to decAmount times
                                     ' the count. For example, 10000 x 2 x 1 / 100 = 200.
                                     lChgAmount = ((decAmount * lBlkNo * lSlabRow.Item("Percentage")) / 100)
@@ -407,7 +407,7 @@ Not_applicable_slab_found:
                 ' The bank nature selects which service tax routine is used. Both get the same
                 ' arguments, including the round-off value.
                 Select Case GetBankNature()
-                    Case Enums.EnumClass.BankNature.AndhraUttarPrdeshRURALBANK
+                    Case Enums.EnumClass.BankNatureEnum.AndhraUttarPrdeshRURALBANK
 
                         lServiceTaxAmt = GetServiceTaxApplicableAUCB(pChargesNo, pRetPLAcno, pPatternNo, pSubPatternNo, lBlockValue, lChgAmount, 0, pOutServiceTaxInfo, pOutServiceTaxVouchInfo, pServiceTaxApplicable, ldefault, pDefChg_CommAmt)
                     Case Else

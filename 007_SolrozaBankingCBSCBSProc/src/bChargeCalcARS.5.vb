@@ -263,7 +263,7 @@ Partial Public Class bChargeCalcARS
 
                 ' Co-operative banks charge only whole blocks: 2.5 blocks is charged as 2 ×
                 ' BlockCharge. Fixed is then added only when part of a block remains, here 0.5.
-                If GetBankNature() = BankNature.CooperativeBank Then
+                If GetBankNature() = BankNatureEnum.CoOperativeBank Then
                     If vBlocks >= 0 Then
                         If IsDBNull(vSlabRow("Percentage")) OrElse vSlabRow("Percentage") <= 0 Then
                             If vSlabRow("BlockNo") > 0 Then

@@ -400,7 +400,7 @@ Partial Public Class bClearingTransactions
                         objDlyPost.TrnDate = vTranDate
                         objDlyPost.Amount = .Item(intCnt).Amount
 
-                        If GetBankNature = BankNature.OVERSEAS Then
+                        If GetBankNature = BankNatureEnum.Overseas Then
                             ' Particulars are cut to 100 characters. For overseas banks the drawer
                             ' name is left out.
                             objDlyPost.Particulars = Left(.Item(intCnt).Particulars & " Bk:" & Me.BankCode & ",Clg Br:" & Me.ClgBranch, 100)

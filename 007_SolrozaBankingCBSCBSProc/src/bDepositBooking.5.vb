@@ -342,8 +342,8 @@ Partial Public Class bDepositBooking
             ' instructions and either the breakup type is IntOnDemandType or the bank nature is
             ' Corporative, Federation or CooperativeBank. Every other case takes the simple split
             ' in FillLoanInfo.
-            If (((mLoanRepayWithBreakup = LoanRepayBreakUpType.IntOnDemandType) OrElse (GetBankNature() = BankNature.CooperativeBank) OrElse _
-            (GetBankNature() = BankNature.Federation) OrElse (GetBankNature() = BankNature.CooperativeBank)) _
+            If (((mLoanRepayWithBreakup = LoanRepayBreakUpType.IntOnDemandType) OrElse (GetBankNature() = BankNatureEnum.CoOperativeBank) OrElse _
+            (GetBankNature() = BankNatureEnum.Federation) OrElse (GetBankNature() = BankNatureEnum.CoOperativeBank)) _
             And (bytGenerateRecPayvch = YesNoEnum.Yes)) Then
                 ShowExtraLoanDtl(pobjAccounts, pAmount, pWorkingDate)
             Else
@@ -422,7 +422,7 @@ Partial Public Class bDepositBooking
                 ' outside credit societies, the whole payment goes to principal, e.g. 5000 paid
                 ' splits as 0, 0, 0, 5000.
                 If pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.CreditBalance Or pobjAccounts.AccountMaster.InterestIndDr = InterestIndEnum.AlternateDrCr Then
-                    If GetBankNature() <> BankNature.CreditSociety Then
+                    If GetBankNature() <> BankNatureEnum.CreditSociety Then
                         vsCharges3 = 0
                         vsInterest3 = 0
                         vsPenal3 = 0

@@ -71,7 +71,7 @@ Partial Public Class bDepositMaster
 
         Try
             ' Treasury banks return at once, so every output property keeps its earlier value.
-            If GetBankNature() = EnumClass.BankNature.Treasury Then
+            If GetBankNature() = EnumClass.BankNatureEnum.Treasury Then
                 Exit Sub
             End If
             mLateMonths = PreMatureMonths

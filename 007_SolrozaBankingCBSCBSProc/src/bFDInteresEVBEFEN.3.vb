@@ -124,7 +124,7 @@ Partial Public Class bFDInteresEVBEFEN
                     End If
                     ' This overwrites the previous value rather than adding to it, on both
                     ' provision paths.
-                    If getBankNature = BankNature.Nationalised Then
+                    If getBankNature = BankNatureEnum.Nationalised Then
                         .EnticipatedInterest = pIntAmt
                     End If
 

@@ -135,7 +135,7 @@ Partial Public Class bGuaranteeIssue
 
                 ' For these three bank natures a guarantee may be checked against a limit that
                 ' is not yet authorised.
-                If getBankNature() <> BankNature.eSourceIndosuez And getBankNature() <> BankNature.eSourceStandardChartered And getBankNature() <> BankNature.eSourceHSBC Then
+                If getBankNature() <> BankNatureEnum.eSourceIndosuez And getBankNature() <> BankNatureEnum.eSourceStandardChartered And getBankNature() <> BankNatureEnum.eSourceHSBC Then
                     If objGntLimit.Authorised = 0 Then
                         ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0722")
                         Return False
@@ -569,7 +569,7 @@ Exit_Function:
 
                             ' Only for this bank nature is a non-zero appropriation reverted
                             ' after a revoke.
-                            If getBankNature() = BankNature.eSourceIDBI Then
+                            If getBankNature() = BankNatureEnum.eSourceIDBI Then
                                 If AppropAmt <> 0 Then RevertGuaranteeAppropriation(1)
                             End If
 

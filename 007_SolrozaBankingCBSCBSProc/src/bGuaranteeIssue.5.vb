@@ -40,7 +40,7 @@ Partial Public Class bGuaranteeIssue
                         ' The reversal runs only for this bank type, only when an amount was
                         ' set aside, and only after the entries post.
                         If PostAcEntriesOnBGInvoke() = True Then
-                            If GetBankNature() = BankNature.NABARD Then
+                            If GetBankNature() = BankNatureEnum.NABard Then
                                 If Me.AppropAmt <> 0 Then
                                     Me.RevertGuaranteeAppropriation(AppropriationStatus.Revert)
                                 End If

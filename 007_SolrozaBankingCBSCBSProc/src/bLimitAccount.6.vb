@@ -79,13 +79,13 @@ Partial Public Class bLimitAccount
                             Pass = GenerateInspectionSchedule()
                         End If
 
-                        If GetBankNature() = EnumClass.BankNature.BankOfDhaka Or GetBankNature = 20 Then
+                        If GetBankNature() = EnumClass.BankNatureEnum.BankOfDhaka Or GetBankNature = 20 Then
                             If Me.ReviewFreq > 0 Then
                                 Pass = GenerateReviewSchedule()
                             End If
                         End If
 
-                        If GetBankNature() = EnumClass.BankNature.GujaratStateCooPBank_Ltd Or IsRuleEnable(EnumClass.RuleNo.LoanValueDateCharges) Then
+                        If GetBankNature() = EnumClass.BankNatureEnum.GujaratStateCooPBank_Ltd Or IsRuleEnable(EnumClass.RuleNo.LoanValueDateCharges) Then
                             ' A charge voucher needs both a non-zero charge amount and a non-zero
                             ' charge account.
                             If mvarProcessingChgAmt <> 0 And mvarProcessingChgAcNo <> 0 Then
@@ -99,7 +99,7 @@ Partial Public Class bLimitAccount
                     Else
                         ' For changes other than Limit_Acc, a review schedule is added only when
                         ' none exists yet. A new limit always gets one.
-                        If GetBankNature() = EnumClass.BankNature.BankOfDhaka Or GetBankNature = 20 Then
+                        If GetBankNature() = EnumClass.BankNatureEnum.BankOfDhaka Or GetBankNature = 20 Then
                             If Me.ReviewFreq > 0 Then
                                 'IS EXIT RECORD IN REVIEW SCHEDULE?
                                 If Me.CheckAlreadyExitRecord(Me.Acno, Me.LimitNumber) = False Then
@@ -137,7 +137,7 @@ Partial Public Class bLimitAccount
 
 
                     If pAuthoId = EnumClass.AuthoIDEnum.Limit_Acc_Security Then
-                        If GetBankNature() = EnumClass.BankNature.JKBank Then
+                        If GetBankNature() = EnumClass.BankNatureEnum.JKBank Then
                             Dim objLoanParam As New dLoanAccountTypePara
                             If objLoanParam.IsGoldMaxplus(Me(Acno), gAcCurrency(Acno)) = True Then
                                 Dim lWorkingDate As Object

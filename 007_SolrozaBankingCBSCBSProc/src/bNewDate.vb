@@ -355,7 +355,7 @@ Partial Public Class bNewDate
                             .ProvisionDate = EffectiveDate
                             ' Only urban cooperative banks take the receipt-printed flag from the
                             ' account type. All others mark the receipt as printed.
-                            If GetBankNature() = EnumClass.BankNature.UrbanCooperative Then
+                            If GetBankNature() = EnumClass.BankNatureEnum.UrbanCooperativeBank Then
                                 If objDaily.Accounts.AccountType.RenewFDReceiptPrint = 1 Then
                                     .FDRprinted = 1
                                 Else

@@ -307,8 +307,8 @@ Partial Public Class bNpaCal
                     End If
                     ' The indicator 7 interest vouchers are posted only for banks that are neither
                     ' MCB nor UCB.
-                    If GetBankNature() <> BankNature.MCB Then
-                        If GetBankNature() <> BankNature.UrbanCooperative Then
+                    If GetBankNature() <> BankNatureEnum.MCB Then
+                        If GetBankNature() <> BankNatureEnum.UrbanCooperativeBank Then
                             If lintDrIntIndicator = DrInterestIndicator.DoNotComputeInterest And ldblNPAProvisionInt > 0 Then
                                 GenerateIntInd7Vouchers(pAcno, pBaseType, ldblNPAProvisionInt, pBranchCode, pWorkingDate, pOpr, pEntryNode, "", pCurrencyCode)
                             End If

@@ -151,7 +151,7 @@ Partial Public Class bOCCOBCReceive
                         End If
 
                         'GET THE CONTROLLING BRANCH AND SCHEDULE NO FROM BILLS CONTROL BRANCH TABLE  
-                        If GetBankNature() <> EnumClass.BankingNatureType.Zonal AndAlso ReceiveBy <> EnumClass.OCCOBCReceiveBy.Clearing Then
+                        If GetBankNature() <> EnumClass.BankNatureEnum.Zonal AndAlso ReceiveBy <> EnumClass.OCCOBCReceiveBy.Clearing Then
                             If Not fIsSchInCtrl(.branchcode, .billtype, .number) Then lValid = False
                         End If
                     End If
@@ -411,7 +411,7 @@ Partial Public Class bOCCOBCReceive
                         ModuleType = EnumClass.ModuleTypesEnum.OBC
                     Case Else
                         ModuleType = EnumClass.ModuleTypesEnum.OCC
-                        If GetBankNature() = EnumClass.BankingNatureType.IndxDep And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
+                        If GetBankNature() = EnumClass.BankNatureEnum.IndxDep And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
                             'Post only GL of "Primary Sector" by Clearing ONLY when BNT is 10/Indag(So r.i. dag bank passes GL of only p.s. by clearing Normal)
                             'BUT for OSBC/SOBC no need to post any other sector's GL because all bills of all Fin.Sectors is to be POSTED "only by primary sector"
                             'i.e. to imped. dag bank
@@ -425,13 +425,13 @@ Partial Public Class bOCCOBCReceive
                 ' The three postings differ only in particulars and in the last argument. That
                 ' argument is 0 for IndxDep, and mOrgBranchCode for FinIncusion and for all other
                 ' cases.
-                If GetBankNature() = EnumClass.BankingNatureType.IndxDep And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
+                If GetBankNature() = EnumClass.BankNatureEnum.IndxDep And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
                     vValid = Me.fPostDailyTransaction(ReceiveAmount, EnumClass.passentrytype.CreditEntry, Particulars, lGLAccount, BatchNo, AdviceDate, EnumClass.VoucherSequence.First, ModuleType, True, False, "", vTrnNo, 0, 0)
                     If Not vValid Then
                         fExecAdvClr = False
                         Exit Function
                     End If
-                ElseIf GetBankNature() = EnumClass.BankingNatureType.FinIncusion And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
+                ElseIf GetBankNature() = EnumClass.BankNatureEnum.FinIncusion And ReceiveBy = EnumClass.OCCOBCReceiveBy.ClearingNormal Then
                     vValid = Me.fPostDailyTransaction(ReceiveAmount, EnumClass.passentrytype.CreditEntry, Particulars, lGLAccount, BatchNo, AdviceDate, EnumClass.VoucherSequence.First, ModuleType, True, False, "", vTrnNo, 0, mOrgBranchCode)
                     If Not vValid Then
                         fExecAdvClr = False

@@ -814,7 +814,7 @@ Public Class bStaffSalary
                                         Return False
                                     End If
                                 End If
-                            ElseIf Not (dt.Rows(0).IsNull(("AccountNature"))) AndAlso dt.Rows(0)("AccountNature") = 0 AndAlso GetBankNature() = BankNatureEnum.OBTERO Then
+                            ElseIf Not (dt.Rows(0).IsNull(("AccountNature"))) AndAlso dt.Rows(0)("AccountNature") = 0 AndAlso GetBankNature() = BankNatureEnum.OBTERO_Bank_Ltd Then
                                 ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0046") & "|"
                                 Return False
                             End If

@@ -280,12 +280,12 @@ Partial Public Class bocc
 
                   ' AndAlso binds tighter than OrElse. BasePOD alone qualifies. TermDeposit or
                   ' PurchaseOpenDeposit qualify only when GetBankNature matches BankNatureCode.
-                  If .BaseType = CInt(EnumClass.enumBaseType.BasePOD) OrElse (.BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit) AndAlso GetBankNature() = EnumClass.enumBankNatureCode.BankNatureCode Then
+                  If .BaseType = CInt(EnumClass.enumBaseType.BasePOD) OrElse (.BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit) AndAlso GetBankNature() = EnumClass.BankNatureEnum.BankNatureCode Then
                      'Check for base type
                      If interest > 0 And InterestPrd = EnumClass.OCCOBCIntPrd.interestfromlastdate Then
                         ' Here AndAlso binds only to the PurchaseOpenDeposit test. TermDeposit
                         ' qualifies for the customer interest debit whatever the bank nature.
-                        If .BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit AndAlso GetBankNature() = EnumClass.enumBankNatureCode.BankNatureCode Then
+                        If .BaseType = CInt(EnumClass.enumBaseType.BaseTermDeposit) OrElse OperationType = EnumClass.EnOCCOperationType.PurchaseOpenDeposit AndAlso GetBankNature() = EnumClass.BankNatureEnum.BankNatureCode Then
                            'By OCC Interest. 7460 - 21967 - 11 - 17.06.2009
                            fAcEntriesOnChqPurchase = bBillsCom.PostDailyTrans(nodenumber, _
                                                            interest, _

@@ -93,17 +93,17 @@ Partial Public Class uDailyTransactions
                     If TrnType >= 26 Or VoucherType = 1011 Or VoucherType = 1012 Then Return True
                     UpdateAccounts = objTrans.UpdateBalance(mvarAcNo, CShort(mvarCrDr), mvarAmount, TrnProcessType, CShort(mvarBaseType), mvarBranchCode)
                     'DD,PO,TR,TB,MT cheque deletions in savings bank F7 account 
-                    If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And GetBankNature() <> BankNature.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
+                    If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNatureEnum.SB2 And GetBankNature() <> BankNatureEnum.SB2LB And GetBankNature() <> BankNatureEnum.SB2CB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then
                         If VoucherType = VoucherTypesEnum.DemandDraft Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
                         If VoucherType = VoucherTypesEnum.PayOrder Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         ' Every deletion that reaches this line already meets this test, so
                         ' indicator 3 is always applied here. Drafts and pay orders also get 1 or
                         ' 2 from the lines above.
-                        If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNature.SB2 And GetBankNature() <> BankNature.SB2LB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3) 'stationary cheque
+                        If (mvarBaseType = BaseTypeEnum.Deposit Or mvarBaseType = BaseTypeEnum.LoansAndAdvances) And CrDr > 3 And (TrnType = 21 Or TrnType = 15) And GetBankNature() <> BankNatureEnum.SB2 And GetBankNature() <> BankNatureEnum.SB2LB And (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper <> "MIDETIA" Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3) 'stationary cheque
                     End If
 
                     'DD,PO,TR cheque deletions in int sb2 account banks only.
-                    If TrnProcessType = TransProcessEnum.Deletion And GetBankNature() = BankNature.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
+                    If TrnProcessType = TransProcessEnum.Deletion And GetBankNature() = BankNatureEnum.SB2 And mvarBaseType = BaseTypeEnum.Deposit And CrDr > 3 And (TrnType = 21 Or TrnType = 15) Then
                         If VoucherType = VoucherTypesEnum.DemandDraft Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 1)
                         If VoucherType = VoucherTypesEnum.PayOrder Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 2)
                         If VoucherType = VoucherTypesEnum.TransferVoucher Then objTrans.UpdateAccountMastForInd7Int(mvarAcNo, mvarAmount, 3)

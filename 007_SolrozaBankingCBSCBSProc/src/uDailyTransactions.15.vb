@@ -54,13 +54,13 @@ Partial Public Class uDailyTransactions
                         ElseIf iVchTp = 4 Then
                             ' MICR banks skip the remittance parameter lookup for MT and TT,
                             ' and treat the option as found.
-                            If GetBankNature() = BankNature.MICR Then
+                            If GetBankNature() = BankNatureEnum.MICR Then
                                 bRemitOpt = True
                             Else
                                 bRemitOpt = .GetRecord(ochgDailyTr.BranchCode, RemittanceParam.Mail_Transfer, dblRemitAc)
                             End If
                         ElseIf iVchTp = 20 Then
-                            If GetBankNature() = BankNature.MICR Then
+                            If GetBankNature() = BankNatureEnum.MICR Then
                                 bRemitOpt = True
                             Else
                                 bRemitOpt = .GetRecord(ochgDailyTr.BranchCode, RemittanceParam.Telegraphic_Transfer, dblRemitAc)
@@ -204,7 +204,7 @@ Partial Public Class uDailyTransactions
             ElseIf iVchTp = 3 Then
                 ochgDailyTr.Particulars = "PayOrder " & ochgDailyTr.Particulars
             End If
-            If GetBankNature() = BankNature.MICR Then
+            If GetBankNature() = BankNatureEnum.MICR Then
                 ' On MICR banks a credit MT or TT is posted as a debit on the charge account,
                 ' and the particulars name the customer account. With account 1001 and
                 ' transaction 57 this gives "MT Commission Voucher,against A/c No 1001 Trans#
@@ -233,7 +233,7 @@ Partial Public Class uDailyTransactions
             ' The original credit nature is put back after the charge voucher is inserted. The
             ' income leakage record and the second MICR voucher therefore see Credit, not the
             ' flipped Debit.
-            If GetBankNature() = BankNature.MICR And iCRDR = TransactionNatureEnum.Credit And (iVchTp = 4 Or iVchTp = 20) Then
+            If GetBankNature() = BankNatureEnum.MICR And iCRDR = TransactionNatureEnum.Credit And (iVchTp = 4 Or iVchTp = 20) Then
                 ochgDailyTr.CrDr = iCRDR
             End If
 
@@ -243,7 +243,7 @@ Partial Public Class uDailyTransactions
                                    , ochgDailyTr.CrDr, ochgDailyTr.Particulars, iCharge, pPatNo, pSubPatNo, ochgDailyTr.ActualCharge _
                                    , ochgDailyTr.Amount, _
                                    crTrnAmt, 0)
-            If GetBankNature() = BankNature.MICR Then
+            If GetBankNature() = BankNatureEnum.MICR Then
                 ' On MICR banks an MT or TT, whether debit or credit, gets a second voucher.
                 ' It credits the customer account dblAcNo as TransferWithdraw, with the same
                 ' amount and particulars as the charge voucher.

@@ -37,7 +37,7 @@ Partial Public Class uDailyTransactions
             ' For Pune and Andra bank natures on loan accounts, only receipts (natures below
             ' DEBIT) return early, and only during deletion marking. Every other case for these
             ' accounts goes through the full check.
-            If (GetBankNature() = EnumClass.BankNatureTypes.Pune Or GetBankNature() = EnumClass.BankNatureTypes.Andra) And _
+            If (GetBankNature() = EnumClass.BankNatureEnum.Pune Or GetBankNature() = EnumClass.BankNatureEnum.Andra) And _
             Accounts.BaseType = EnumClass.AccountNatureTypes.Loans Then
                 If blnFromDeletionMarking Then
                     If mvarCrDr < EnumClass.TransactionNatureEnum.DEBIT Then

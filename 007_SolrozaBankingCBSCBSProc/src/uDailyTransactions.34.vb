@@ -85,7 +85,7 @@ Partial Public Class uDailyTransactions
                     ' For this bank nature the paid amount comes from the locker details. Tax is
                     ' worked out once here on the amount plus the penal amount, using the
                     ' ServiceTaxAmount entered there, and the later tax steps keep this value.
-                    If objBankParam.BankNature = BankNature.ELockerRent Then
+                    If objBankParam.BankNature = BankNatureEnum.ELockerRent Then
                         lLockerProposAmt = objTransDetails.LockerDetails.Amount
                         If objLockerBranchparam.GetRecord(objTransDetails.BranchCode, objBankAccount.LockerAccount.LockerType) Then
                             objLockServiceCharge = New bChargeCalc
@@ -175,9 +175,9 @@ Partial Public Class uDailyTransactions
                     objLockServiceCharge = New bChargeCalc
                     objTaxPattern = New STaxPatterns
                     If objTaxPattern.GetRecord(objLockerBranchparam.ServicePatternNo) Then
-                        If objBankParam.BankNature = BankNature.ELockerRent Then
+                        If objBankParam.BankNature = BankNatureEnum.ELockerRent Then
                             lServiceCharge = lServiceCharge
-                        ElseIf objBankParam.BankNature = BankNature.EBank OrElse objLockerParam.AllowServiceTaxInput = 1 Then
+                        ElseIf objBankParam.BankNature = BankNatureEnum.EBank OrElse objLockerParam.AllowServiceTaxInput = 1 Then
                             If objTransDetails.LockerDetails.GetRecord(objTransDetails.BranchCode, objTransDetails.TrnDate, objTransDetails.Auto_Renamed) Then
                                 lServiceCharge = objLockServiceCharge.GetServicetaxNew(Val(objLockerBranchparam.ServiceCode), _
                                                                                      Val(objLockerBranchparam.ServicePatternNo), _
@@ -474,7 +474,7 @@ Partial Public Class uDailyTransactions
                         If objLockerBranchparam.GetRecord(objTransDetails.BranchCode, objBankAccount.LockerAccount.LockerType) Then
                             objLockServiceCharge = New bChargeCalc
                             objTaxPattern = New STaxPatterns
-                            If objBankParam.BankNature = BankNature.ELockerRent Then
+                            If objBankParam.BankNature = BankNatureEnum.ELockerRent Then
                                 lServiceCharge = lServiceCharge
                             ElseIf objTaxPattern.GetRecord(objLockerBranchparam.ServicePatternNo) Then
                                 ' Tax here is based on objTransDetails.Amount, which now holds
@@ -573,7 +573,7 @@ Partial Public Class uDailyTransactions
                     If objLockerBranchparam.GetRecord(objTransDetails.BranchCode, objBankAccount.LockerAccount.LockerType) Then
                         objLockServiceCharge = New bChargeCalc
                         objTaxPattern = New STaxPatterns
-                        If objBankParam.BankNature = BankNature.ELockerRent Then
+                        If objBankParam.BankNature = BankNatureEnum.ELockerRent Then
                             lServiceCharge = lServiceCharge
                         ElseIf objTaxPattern.GetRecord(objLockerBranchparam.ServicePatternNo) Then
                             ' Tax here is based on objTransDetails.Amount, which is still the full
@@ -757,7 +757,7 @@ Partial Public Class uDailyTransactions
                         If objLockerBranchparam.GetRecord(objTransDetails.BranchCode, objBankAccount.LockerAccount.LockerType) Then
                             objLockServiceCharge = New bChargeCalc
                             objTaxPattern = New STaxPatterns
-                            If objBankParam.BankNature = BankNature.ELockerRent Then
+                            If objBankParam.BankNature = BankNatureEnum.ELockerRent Then
                                 lServiceCharge = lServiceCharge
                             ElseIf objTaxPattern.GetRecord(objLockerBranchparam.ServicePatternNo) Then
                                 lServiceCharge = objLockServiceCharge.GetServicetaxNew(Val(objLockerBranchparam.ServiceCode), Val(objLockerBranchparam.ServicePatternNo), _

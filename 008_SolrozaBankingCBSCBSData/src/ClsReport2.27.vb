@@ -512,7 +512,7 @@ Partial Public Class ClsReport2
                 ' These labels are renamed only for this bank nature. An error when a label is
                 ' missing from the layout is ignored.
                 Try
-                    If getBankNature() = BankNature.FenranixBank Then
+                    If getBankNature() = BankNatureEnum.FenranixBank Then
                         CType(objCall.m_Report.ReportDefinition.ReportObjects("lbl20pt"), TextObject).Text = "Action Code"
                         CType(objCall.m_Report.ReportDefinition.ReportObjects("lblGovtGuarantee"), TextObject).Text = "Weaker Code"
                     End If
@@ -794,7 +794,7 @@ Partial Public Class ClsReport2
                 Try
                     ' The two risk category fields are shown only for this bank nature. Errors
                     ' when they are missing from the layout are ignored.
-                    If getBankNature() = BankNature.BridafenBank Then
+                    If getBankNature() = BankNatureEnum.BridafenBank Then
                         CType(objCall.m_Report.ReportDefinition.ReportObjects("RiskCatogeryDocType"), TextObject).ObjectFormat.EnableSuppress = False
                         CType(objCall.m_Report.ReportDefinition.ReportObjects("RiskCatogeryTranType"), TextObject).ObjectFormat.EnableSuppress = False
                     End If

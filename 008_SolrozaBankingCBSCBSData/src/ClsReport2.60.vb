@@ -87,7 +87,7 @@ Partial Public Class ClsReport2
                     ' On other databases an urban bank still shows the GL account number as the
                     ' credit account, while other bank natures show the counter leg's own account
                     ' number.
-                    If getBankNature = Enums.EnumClass.BankNature.UrbanCooperative Then
+                    If getBankNature = Enums.EnumClass.BankNatureEnum.UrbanCooperativeBank Then
                         sql.Append(" select * from ( ")
                         sql.Append(" select * from ( ")
                         sql.Append(" SELECT top 1 at.GLaccountnumber as CreditAcNo, ")

@@ -92,7 +92,7 @@ Partial Public Class clsReport4
                     SBAgent.Append(" And b.AcNo Between " & dblStAcNo & " And " & dblEnAcNo)
                     SBAgent.Append(" and b.Importdate between '" & GetDateStringForSQL(varStDate, False) & "' and '" & GetDateStringForSQL(varEnDate, False) & "') x group by x.agentcode, x.agentname, x.accountcode, x.transactiondate, Alphacode, CurrencyCode order by x.AlphaCode,agentcode,agentName ")
                 Case 3 'Result Wise Detail
-                    If getBankNature() = BankNature.CooperativeBank Then
+                    If getBankNature() = BankNatureEnum.CoOperativeBank Then
                         If rptObj.GetReport(ERP.DailyDepositColIndFullRegister, RptFileTypeEnum.Pdf, True) = False Then Return Nothing
                         strsql = "Full Register "
                         strsql = strsql & " For the Date From " & varStDate.ToString("dd-MMM-yyyy", New System.Globalization.CultureInfo("EN-US")) & " To " & varEnDate.ToString("dd-MMM-yyyy", New System.Globalization.CultureInfo("EN-US")) & " "
@@ -169,7 +169,7 @@ Partial Public Class clsReport4
 
                     strsql = "List of Accounts Who Have Defaulted in Depositing Money " & strsql
 
-                    If getBankNature() = BankNature.CooperativeBank Then
+                    If getBankNature() = BankNatureEnum.CoOperativeBank Then
                         SBAgent.Append(" select dm.DepositDate,la.lienforaccount,dm.acno,a.name,installmentfrequency," & GetIsNullForSQL() & "(dueinstallament,0) dueInst," & GetIsNullForSQL() & "(paidinstallment,0) paidInst, ")
                         SBAgent.Append(" la.lienname,la.lienalphacode,agent,da.agentname, ")
                         ' Frequencies outside 2 to 5 get a null label.
@@ -419,7 +419,7 @@ Partial Public Class clsReport4
                         sumLienAsOnBal.Append(" Order By A.BranchCode, A.Code ")
                     End If
                 Case 8 'Daily Deposit Scroll [Col Ind]
-                    If getBankNature() = BankNature.CooperativeBank Then
+                    If getBankNature() = BankNatureEnum.CoOperativeBank Then
                         If rptObj.GetReport(ERP.DailyDepositGrScrollsCollind, RptFileTypeEnum.Pdf, True) = False Then Return Nothing
                         strsql = "Daily Deposit Transaction Scroll As On " & varStDate
 
@@ -568,7 +568,7 @@ Partial Public Class clsReport4
             ' sumLienAsOnBal empty, so that case must stay out of this test. Report 3
             ' (co-operative) and report 8 both need a layout with a
             ' DailyDepositTransactionScrollSumm subreport.
-            If intRepNo = 8 OrElse (intRepNo = 3 AndAlso getBankNature() = BankNature.CooperativeBank) Then
+            If intRepNo = 8 OrElse (intRepNo = 3 AndAlso getBankNature() = BankNatureEnum.CoOperativeBank) Then
                 dtSub = OpenDataTable(sumLienAsOnBal.ToString, "", True)
                 rptObj.m_Report.Subreports("DailyDepositTransactionScrollSumm").Database.Tables(0).SetDataSource(dtSub)
             End If

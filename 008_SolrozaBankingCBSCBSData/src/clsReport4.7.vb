@@ -292,7 +292,7 @@ Partial Public Class clsReport4
             End If
 
             'MODIFIED THE SQL TO AVOID DUPLICATES ENTRIES IN EXTRACT REPORT , ORDER BY CLAUSE IS ADDED ON 11/07/09
-            If (getBankNature() = EnumClass.BankNature.NBFC) Then
+            If (getBankNature() = EnumClass.BankNatureEnum.NBFC) Then
                 ' NBFC banks also get the tender and ICC rows. Other banks get only the
                 ' remittance and OBC rows.
                 SQL1 = sql.ToString + " union all " + sqlTenderU.ToString + " union all " + sqlFinal.ToString + " union all " + sqlIcc.ToString + " Order By a.Acno "

@@ -229,7 +229,7 @@ Optional ByVal strTmpTable As String = "", Optional ByVal iBankNature As Short =
             GetServiceTaxDaily = Nothing
             ' In this mode the temp table is changed in place before it is read. Running it twice
             ' on the same table repeats the changes.
-            If iBankNature = Enums.EnumClass.BankNature.Finacle Then
+            If iBankNature = Enums.EnumClass.BankNatureEnum.Finacle Then
                 ' This replaces staxpattern, which holds a staxpatterns auto value, with that
                 ' pattern's patterncode. Rows with no match keep their old value.
                 strQuery = " update " & strTmpTable & " set staxpattern = s.patterncode from " & strTmpTable & "  t,staxpatterns s where t.staxpattern=s.auto "

@@ -88,7 +88,7 @@ Partial Public Class clsReport5
             ' For JCB back-dated runs the NPA filter must test the historical code from the i2
             ' join, not the current code on accountmaster. This only works in query text that
             ' includes that join.
-            If intBankNature = EnumClass.BankSysNature.JCB And mWorkingDate <> vrLStDate Then
+            If intBankNature = EnumClass.BankNatureEnum.JCB And mWorkingDate <> vrLStDate Then
                 sbAmount = Replace(sbAmount, "am.NPACode", "i2.NPACode")
             End If
 
@@ -132,7 +132,7 @@ Partial Public Class clsReport5
 
             ' Assigned after the DB-specific form, so for this bank nature NpaInterest is always
             ' added to NPAINT on either database.
-            If intBankNature = EnumClass.BankSysNature.SongyaBankingsystem Then
+            If intBankNature = EnumClass.BankNatureEnum.SongyaBankingsystem Then
                 stradv = " (ISNULL(interestind7,0) + ISNULL(NpaInterest,0) + ISNULL(penalinterestind7,0)) AS NPAINT"
             End If
 
@@ -257,7 +257,7 @@ Partial Public Class clsReport5
 
                 Else
 
-                    If intBankNature = EnumClass.BankSysNature.JCB And mWorkingDate <> vrLStDate Then
+                    If intBankNature = EnumClass.BankNatureEnum.JCB And mWorkingDate <> vrLStDate Then
                         ' For a back-dated JCB run, i2 supplies the classification in force on the
                         ' as-on date. It takes the inpaacmaster row with the highest auto among
                         ' rows dated on or before vrLStDate. If that row is reversed or has no
@@ -393,7 +393,7 @@ Partial Public Class clsReport5
                         ' Replace compares case-sensitively by default. Only the exact spellings
                         ' "am.NPACode" and "am.NPASubcode" move to the i2 columns, so new SQL that
                         ' should follow the as-on classification must use that casing.
-                        If intBankNature = EnumClass.BankSysNature.JCB And mWorkingDate <> vrLStDate Then
+                        If intBankNature = EnumClass.BankNatureEnum.JCB And mWorkingDate <> vrLStDate Then
                             strQuery = Replace(strQuery, "am.NPACode", "i2.NPACode")
                             strQuery = Replace(strQuery, "am.NPASubcode", "i2.NPASubcode")
                         End If
@@ -496,7 +496,7 @@ Partial Public Class clsReport5
 
                     ' Covers the classification branch as well. For the general branch it changes
                     ' nothing, since no am.NPACode text remains after the first rewrite.
-                    If intBankNature = EnumClass.BankSysNature.JCB And mWorkingDate <> vrLStDate Then
+                    If intBankNature = EnumClass.BankNatureEnum.JCB And mWorkingDate <> vrLStDate Then
                         strQuery = Replace(strQuery, "am.NPACode", "i2.NPACode")
                         strQuery = Replace(strQuery, "am.NPASubcode", "i2.NPASubcode")
 

@@ -241,7 +241,7 @@ Partial Public Class clsReport5
                             ' BY does not decide the row order the report receives. A co-operative
                             ' bank sorts ascending for ProfitLoss and descending otherwise; other
                             ' banks use the reverse.
-                            If bnkNature = BankNature.CooperativeBank Then
+                            If bnkNature = BankNatureEnum.CoOperativeBank Then
                                 sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & ", a.indexid, b.indexid, c.indexid ")
                             Else
                                 sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & ", a.indexid, b.indexid, c.indexid ")
@@ -278,7 +278,7 @@ Partial Public Class clsReport5
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and x.Branchcode =g.BranchCode ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
-                            If bnkNature = BankNature.CooperativeBank Then
+                            If bnkNature = BankNatureEnum.CoOperativeBank Then
                                 sSQL.Append(" order by b.scheduleno,Balancesheettype  " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & " , a.indexid, b.indexid, c.indexid ")
                             Else
                                 sSQL.Append(" order by b.scheduleno,Balancesheettype  " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & " , a.indexid, b.indexid, c.indexid ")
@@ -352,7 +352,7 @@ Partial Public Class clsReport5
                         End If
 
 
-                        If bnkNature = BankNature.CooperativeBank Then
+                        If bnkNature = BankNatureEnum.CoOperativeBank Then
                             sSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & ", aindexid, bindexid, cindexid ")
                         Else
                             sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & ", aindexid, bindexid, cindexid")
@@ -393,7 +393,7 @@ Partial Public Class clsReport5
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ")")
 
-                            If bnkNature = BankNature.CooperativeBank Then
+                            If bnkNature = BankNatureEnum.CoOperativeBank Then
                                 sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & ", a.indexid, b.indexid, c.indexid ")
                             Else
                                 sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & ", a.indexid, b.indexid, c.indexid")
@@ -423,7 +423,7 @@ Partial Public Class clsReport5
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and x.Branchcode =g.BranchCode) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
-                            If bnkNature = BankNature.CooperativeBank Then
+                            If bnkNature = BankNatureEnum.CoOperativeBank Then
                                 sSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & " , a.indexid, b.indexid, c.indexid ")
                             Else
                                 sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & ", a.indexid, b.indexid, c.indexid")
@@ -474,7 +474,7 @@ Partial Public Class clsReport5
                         End If
 
 
-                        If bnkNature = BankNature.CooperativeBank Then
+                        If bnkNature = BankNatureEnum.CoOperativeBank Then
                             sSQL.Append(" order by Balancesheettype  " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, " ", "desc") & ", aindexid, bindexid, cindexid ")
                         Else
                             sSQL.Append(" order by Balancesheettype " & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "desc", " ") & ", aindexid, bindexid, cindexid")

@@ -273,7 +273,7 @@ Partial Public Class dAccounts
             If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 Select Case nBankNature
-                    Case BankNature.GSCO, BankNature.GSCMFACT
+                    Case BankNatureEnum.GSCO, BankNatureEnum.GSCMFACT
                         ' For these banks, BaseType 3 and 4 print "For," plus the customer name as
                         ' CompanyName, while JointName stays the customer name. BaseType 1, 2 and
                         ' any other value get an empty CompanyName.
@@ -305,7 +305,7 @@ Partial Public Class dAccounts
             ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
                 Select Case nBankNature
-                    Case BankNature.MEGHALAYA
+                    Case BankNatureEnum.MEGHALAYA
                         sSQL = " Select decode(c.BaseType,1,'',2,'',3,'' || c.Name,4,'' || c.Name, '' ) as CompanyName , c.Name as JointName "
                         ' In Oracle an empty string is null, so nvl(x,'') changes nothing. The
                         ' concatenation still works because || treats null as empty.

@@ -180,11 +180,11 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho > 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " DD-Cancellation Entries^" & AuthoIDEnum.DDCancel & "|"
 
             '''' Zero Balance Account Open
-            If mWorkingDate <> #12:00:00 AM# AndAlso getBankNature() <> BankNature.BMCB AndAlso getBankNature() <> BankNature.NonProfit AndAlso getBankNature() <> BankNature.NAMASTE AndAlso getBankNature() <> BankNature.UrbanCooperative Then
+            If mWorkingDate <> #12:00:00 AM# AndAlso getBankNature() <> BankNatureEnum.BMCB AndAlso getBankNature() <> BankNatureEnum.NonProfit AndAlso getBankNature() <> BankNatureEnum.NAMASTE AndAlso getBankNature() <> BankNatureEnum.UrbanCooperativeBank Then
                 ' These three counts run only for NUTFB and only when a working date was passed.
                 ' An omitted mWorkingDate defaults to Nothing, which for Date equals #12:00:00
                 ' AM#, so the whole block is skipped.
-                If getBankNature() = BankNature.NUTFB Then
+                If getBankNature() = BankNatureEnum.NUTFB Then
                     TotUnAutho = GetAccountOpenWithzerobalance(BranchID, mWorkingDate)
                     If TotUnAutho > 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " A/c Open With 0 Balance Entries^" & "999" & "|"
 
@@ -209,7 +209,7 @@ Partial Public Class dBranchDayEnd
 
             ' The borrowing and advance checks apply only to CFA banks. Both pass mWorkingDate
             ' through as given.
-            If getBankNature() = BankNature.CFA Then
+            If getBankNature() = BankNatureEnum.CFA Then
                 ''Finding un authorisation check in day end
                 TotUnAutho = GetCFATransactionBorrowing(BranchID, mWorkingDate)
                 If TotUnAutho > 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " CFA Transactions Borrowing Entries^" & AuthoIDEnum.CFATransaction & "|"
@@ -239,10 +239,10 @@ Partial Public Class dBranchDayEnd
             ' Customer Document Received is also counted in the VALVATIA block above with the same
             ' query. If BankShortName is VALVATIA and the nature is one of these three, code 1002
             ' appears twice with the same count.
-            If getBankNature() = BankNature.ZENTAVIA Or getBankNature() = BankNature.NAMASTE Or getBankNature() = BankNature.JPSF Then
+            If getBankNature() = BankNatureEnum.ZENTAVIA Or getBankNature() = BankNatureEnum.NAMASTE Or getBankNature() = BankNatureEnum.JPSF Then
                 Dim objSqlStr As String = ""
                 Dim objTotalUnAutho As Object
-                If getBankNature() = BankNature.ZENTAVIA Then
+                If getBankNature() = BankNatureEnum.ZENTAVIA Then
                     ''Buffering thumb impressions
                     objSqlStr = "select count(distinct t.BatchId) from thumbimpressions t" _
                                 & " Where " & GetIsNullForSQL() + "(t.Authorised,0)=0" _
@@ -385,7 +385,7 @@ Partial Public Class dBranchDayEnd
                 End If
 
                 ''Customer signature history data check
-                If getBankNature() = BankNature.NAMASTE Then
+                If getBankNature() = BankNatureEnum.NAMASTE Then
                     ' The explicit "= 0 or is null" test treats a NULL authorised the same way as
                     ' the null-wrapped checks elsewhere.
                     objSqlStr = "select count(*) from custsignhistory ch where  ch.branchcode=" & BranchID & " and  (ch.authorised=0 or ch.authorised is null)"

@@ -70,7 +70,7 @@ Partial Public Class dCustomerAlerts
                 If Val(dtMain.Rows(I)("isLive1").ToString) = 0 Then Continue For
                 ' Email is forced on here first, so the address check that follows can still turn
                 ' it off for a blank or "@" address.
-                If mBankNature = BankNature.CRBank Then
+                If mBankNature = BankNatureEnum.CRBank Then
                     dtMain.Rows(I)("EmailAllowed") = 1
                     dtMain.Rows(I)("EmailAlert1") = 1
                 End If
@@ -202,7 +202,7 @@ Partial Public Class dCustomerAlerts
                           " and A.AcType=apOrg.AcType and a.CurrencyCode=apOrg.CurrencyCode" & _
                           " and apOrg.AlertCode=" & AlertType.WEEKLYBALCONFIRMATION & " and (apOrg.LastExecutedUpto is null or '" & GetDateStringForSQL(dWorkingDate.AddDays(-7), False) & "' > apOrg.LastExecutedUpto) " & _
                           " and am.ClearBalance > " & GetIsNullForSQL() & "(apOrg.MinBalance,0)")
-            If mBankNature <> BankNature.CRBank Then strSQL.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
+            If mBankNature <> BankNatureEnum.CRBank Then strSQL.Append(" and (cu.WAPAllowed=1 or cu.EmailAllowed=1) ")
 
             dtMain = OpenDataTable(strSQL.ToString, "", True)
             If dtMain.Rows.Count = 0 Then Exit Try
@@ -218,7 +218,7 @@ Partial Public Class dCustomerAlerts
                 If dtMain.Rows(I).IsNull("AcNo1") Then dtMain.Rows(I)("IsLive1") = dtMain.Rows(I)("IsLive2")
                 If dtMain.Rows(I).IsNull("AcNo1") Then dtMain.Rows(I)("EmailAlert1") = dtMain.Rows(I)("EmailAlert2")
                 If Val(dtMain.Rows(I)("isLive1").ToString) = 0 Then Continue For
-                If mBankNature = BankNature.CRBank Then
+                If mBankNature = BankNatureEnum.CRBank Then
                     dtMain.Rows(I)("EmailAllowed") = 1
                     dtMain.Rows(I)("EmailAlert1") = 1
                 End If

@@ -86,7 +86,7 @@ Partial Public Class dCustomerAlerts
 
                 ' Forcing both flags to 1 makes the e-mail check below treat the alert as wanted
                 ' for this bank nature.
-                If mBankNature = EnumClass.BankNature.WellarixBank Then
+                If mBankNature = EnumClass.BankNatureEnum.WellarixBank Then
                     'For this bank, E-Mail Addresses are not collected and the E-Mail address
                     'is shown as the last transaction PDF page.
                     dtResults.Rows(intCount).Item("EmailAllowed") = 1
@@ -251,7 +251,7 @@ Partial Public Class dCustomerAlerts
                 Exit Sub
             End If
 
-            If mBankNature = EnumClass.BankNature.WellarixBank Then
+            If mBankNature = EnumClass.BankNatureEnum.WellarixBank Then
                 'For this bank, E-Mail Addresses are not collected and the E-Mail address
                 'is shown as the last transaction PDF page.
                 dtResults.Rows(0).Item("EmailAllowed") = 1

@@ -55,7 +55,7 @@ Partial Public Class dCustomerAlerts
             If Val(objdt.Rows(0)("isLive1").ToString) = 0 Then Exit Sub
             ' This must come before the address check below, so a forced e-mail alert is still
             ' dropped when the address is blank or just "@".
-            If mBankNature = BankNature.ModelDevelopmentBank Then
+            If mBankNature = BankNatureEnum.ModelDevelopmentBank Then
                 objdt.Rows(0)("EmailAllowed") = 1
                 objdt.Rows(0)("EmailAlert1") = 1
             End If
@@ -194,7 +194,7 @@ Partial Public Class dCustomerAlerts
             ' for this event.
             If Val(objdt.Rows(0)("isLive1").ToString) = 0 Then Exit Sub
 
-            If mBankNature = BankNature.ModelDevelopmentBank Then
+            If mBankNature = BankNatureEnum.ModelDevelopmentBank Then
                 objdt.Rows(0)("EmailAllowed") = 1
                 objdt.Rows(0)("EmailAlert1") = 1
             End If

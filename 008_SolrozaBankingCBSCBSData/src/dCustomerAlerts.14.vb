@@ -50,7 +50,7 @@ Partial Public Class dCustomerAlerts
                 If dtCustomer.Rows(dc).IsNull("Code1") Then dtCustomer.Rows(dc).Item("EmailAlert1") = dtCustomer.Rows(dc).Item("EmailAlert2")
                 ' Val of an empty string is 0, so a null IsLive1 also skips the customer.
                 If Val(dtCustomer.Rows(dc).Item("isLive1").ToString) = 0 Then GoTo NextRec
-                If mBankNature = EnumClass.BankNature.ImpericialBank Then
+                If mBankNature = EnumClass.BankNatureEnum.ImpericialBank Then
                     dtCustomer.Rows(dc).Item("EmailAllowed") = 1
                     dtCustomer.Rows(dc).Item("EmailAlert1") = 1
                 End If
@@ -188,7 +188,7 @@ NextRec:
                 If dtCustomer.Rows(dc).IsNull("Code1") Then dtCustomer.Rows(dc).Item("IsLive1") = dtCustomer.Rows(dc).Item("IsLive2")
                 If dtCustomer.Rows(dc).IsNull("Code1") Then dtCustomer.Rows(dc).Item("EmailAlert1") = dtCustomer.Rows(dc).Item("EmailAlert2")
                 If Val(dtCustomer.Rows(dc).Item("isLive1").ToString) = 0 Then GoTo NextRec
-                If mBankNature = EnumClass.BankNature.ImpericialBank Then
+                If mBankNature = EnumClass.BankNatureEnum.ImpericialBank Then
                     dtCustomer.Rows(dc).Item("EmailAllowed") = 1
                     dtCustomer.Rows(dc).Item("EmailAlert1") = 1
                 End If

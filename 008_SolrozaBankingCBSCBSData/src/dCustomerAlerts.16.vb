@@ -60,7 +60,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             ' alert is queued.
             If Val(dtCustMst.Rows(0).Item("isLive1").ToString) = 0 Then Exit Sub
             ' Cooperative banks force e-mail on whatever the stored flags say.
-            If mBankNature = Enums.EnumClass.BankNature.CooperativeBank Then
+            If mBankNature = Enums.EnumClass.BankNatureEnum.CoOperativeBank Then
                 dtCustMst.Rows(0).Item("EmailAllowed") = 1
                 dtCustMst.Rows(0).Item("EmailAlert1") = 1
             End If
@@ -194,7 +194,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 If dtCustMst.Rows(i).IsNull("Code1") = True Then dtCustMst.Rows(i).Item("EmailAlert1") = dtCustMst.Rows(i).Item("EmailAlert2")
 
                 If Val(dtCustMst.Rows(i).Item("isLive1").ToString) = 0 Then Continue For
-                If mBankNature = Enums.EnumClass.BankNature.CooperativeBank Then
+                If mBankNature = Enums.EnumClass.BankNatureEnum.CoOperativeBank Then
                     dtCustMst.Rows(i).Item("EmailAllowed") = 1
                     dtCustMst.Rows(i).Item("EmailAlert1") = 1
                 End If

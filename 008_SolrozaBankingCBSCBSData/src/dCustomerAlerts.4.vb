@@ -70,7 +70,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
                 If Val(objDataTableTemp.Rows(intCount).Item("isLive1").ToString) = 0 Then GoTo NextRecord
                 ' IIBF banks get e-mail switched on here. The next line can still switch it off
                 ' when the EmailID is blank or just "@", so this order must stay.
-                If mBankNature = BankNature.IIBF Then
+                If mBankNature = BankNatureEnum.IIBF Then
                     objDataTableTemp.Rows(intCount).Item("EmailAllowed") = 1
                     objDataTableTemp.Rows(intCount).Item("EmailAlert1") = 1
                 End If
@@ -232,7 +232,7 @@ NextRecord:
                 If objDataTableTemp.Rows(intCount).IsNull("AcNo1") Then objDataTableTemp.Rows(intCount).Item("EmailAlert1") = objDataTableTemp.Rows(intCount).Item("EmailAlert2")
 
                 If Val(objDataTableTemp.Rows(intCount).Item("isLive1").ToString) = 0 Then GoTo NextRecord
-                If mBankNature = BankNature.IIBF Then
+                If mBankNature = BankNatureEnum.IIBF Then
                     objDataTableTemp.Rows(intCount).Item("EmailAllowed") = 1
                     objDataTableTemp.Rows(intCount).Item("EmailAlert1") = 1
                 End If

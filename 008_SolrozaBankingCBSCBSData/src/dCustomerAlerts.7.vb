@@ -83,7 +83,7 @@ Partial Public Class dCustomerAlerts
         If Val(dtCBAlerts.Rows(lngIndex3)("isLive1").ToString) = 0 Then Continue For
         ' This bank nature forces e-mail on regardless of customer and account settings. It must
         ' run before the address check below, so a blank address still turns e-mail off.
-        If mBankNature = Enums.EnumClass.BankNature.ProMutual Then
+        If mBankNature = Enums.EnumClass.BankNatureEnum.ProMutual Then
           dtCBAlerts.Rows(lngIndex3)("EmailAllowed") = 1
           dtCBAlerts.Rows(lngIndex3)("EmailAlert1") = 1
         End If
@@ -264,7 +264,7 @@ Partial Public Class dCustomerAlerts
         If Val(dtCBAlerts.Rows(lngIndex3)("isLive1").ToString) = 0 Then Continue For
         ' This forced e-mail must precede the address check, so a blank or "@" address still
         ' disables it.
-        If mBankNature = Enums.EnumClass.BankNature.ProMutual Then
+        If mBankNature = Enums.EnumClass.BankNatureEnum.ProMutual Then
           dtCBAlerts.Rows(lngIndex3)("EmailAllowed") = 1
           dtCBAlerts.Rows(lngIndex3)("EmailAlert1") = 1
         End If

@@ -82,7 +82,7 @@ Partial Public Class dCustomerAlerts
 
                 ' For VCBank, email is forced on before the address check below, so a blank
                 ' address or a bare "@" still turns it off.
-                If mBankNature = EnumClass.BankNature.VCBank Then
+                If mBankNature = EnumClass.BankNatureEnum.VCBank Then
                     rsTransactions.Rows(iIndex).Item("EmailAllowed") = 1
                     rsTransactions.Rows(iIndex).Item("EmailAlert1") = 1
                 End If
@@ -252,7 +252,7 @@ Partial Public Class dCustomerAlerts
                     Continue For
                 End If
 
-                If mBankNature = EnumClass.BankNature.VCBank Then
+                If mBankNature = EnumClass.BankNatureEnum.VCBank Then
                     rsTransactions.Rows(iIndex).Item("EmailAllowed") = 1
                     rsTransactions.Rows(iIndex).Item("EmailAlert1") = 1
                 End If

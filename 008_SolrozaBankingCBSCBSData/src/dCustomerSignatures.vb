@@ -123,8 +123,8 @@ Public Class dCustomerSignatures
             If blnIsAcNo = True Then
                 blnUseSignServer = True
                 strSql = "SELECT COUNT(AcNo) FROM Signatures WHERE AcNo=" & CustAcNo & " AND " & GetIsNullForSQL() & "(Authorised,0)=0 and auto > 0 "
-            ElseIf intBankNature = BankNature.TalleVex OrElse intBankNature = BankNature.FennoMex _
-                OrElse intBankNature = BankNature.CyvaZa OrElse intBankNature = BankNature.CydeNex Then
+            ElseIf intBankNature = BankNatureEnum.TalleVex OrElse intBankNature = BankNatureEnum.FennoMex _
+                OrElse intBankNature = BankNatureEnum.CyvaZa OrElse intBankNature = BankNatureEnum.CydeNex Then
                 strSql = "SELECT " & GetIsNullForSQL() & "(Minor,0) FROM Customer WHERE Code=" & CustAcNo
                 intMinorBefore18 = ExecuteScalar(strSql)
 

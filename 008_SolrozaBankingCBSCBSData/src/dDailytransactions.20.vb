@@ -34,7 +34,7 @@ Partial Public Class dDailytransactions
                      "and a.actype=at.code and a.basetype<>1 and a.currencycode=at.currencycode and a.acno=" & _
                      pAcno & " and a.customernumber>0 "
             If pVchTakenFrom = ModuleTypesEnum.mChequeInstruments Then
-                If getBankNature() = BankNature.CooperativeBank Then
+                If getBankNature() = BankNatureEnum.CoOperativeBank Then
                     If pCrDr > 3 Then
                         lstrsql += " and at.TrnAmtForMobileAlert>0 and at.TrnAmtForMobileAlert<= " & pAmount
                     Else

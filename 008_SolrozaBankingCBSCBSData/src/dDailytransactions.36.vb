@@ -439,7 +439,7 @@ Partial Public Class dDailytransactions
                 decTotalSecureLimit = decSecureLimit + decUnSecureLimit + (iAmount * dTbl.Rows(0)("UnSecurePer")) / 100
             End If
 
-            If getBankNature() = BankNature.SCB Then
+            If getBankNature() = BankNatureEnum.SCB Then
                 ' For SCB banks there is a second ceiling on the full, unweighted amount. For
                 ' example, 450000 existing plus 60000 requested is 510000, which is over 500000
                 ' and is refused even when the share test passes.
@@ -451,7 +451,7 @@ Partial Public Class dDailytransactions
             Else
                 If decTotalSecureLimit > dblShareValue Then
                     Dim BankName As String = CStr(ConfigurationManager.AppSettings("BankShortName") & "").ToUpper()
-                    If BankName = "RCBL" OrElse getBankNature() = BankNature.SCB1 Then
+                    If BankName = "RCBL" OrElse getBankNature() = BankNatureEnum.SCB1 Then
                         If iSecureUnSecureType = 1 Then
                             ' The available limit is the share value grossed up by the percentage,
                             ' less existing limits. For example, share value 10000 at 20 gives

@@ -38,7 +38,7 @@ Public Class dGuaranteeIssue : Inherits DataCommon
                 ' the number they already have, and only Rows(0) is checked, so callers pass a
                 ' single-row table.
                 dt.Rows(0).Item("GuaranteeNo") = dRn.NextNumber(RunningNumbersEnum.GuaranteeNo)
-                If getBankNature() = bankNature.CooperativeBank Then
+                If getBankNature() = BankNatureEnum.CoOperativeBank Then
                     yEndDate = ExecuteScalar("Select YearEndDate from BankParameters")
 
                     ' When YearEndDate is null, the plain running number is kept.

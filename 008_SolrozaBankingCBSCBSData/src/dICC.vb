@@ -374,7 +374,7 @@ Public Class dICC
             ' For a Society, the comma join to clearingbranches requires a row for the drawee bank
             ' and branch, so cheques without one are never listed. A clearing-not-applicable
             ' branch also qualifies here, which the other query does not allow.
-            If getBankNature() = Enums.EnumClass.bankNature.Society Then
+            If getBankNature() = Enums.EnumClass.BankNatureEnum.Society Then
                 strBuilder.Append(" Select c.callingcode,i.icctype, i.iccnumber,i.iccdate,i.iccyear, u.alphacode as operator ,i.creditamount,i.draweebranchname    ")
                 strBuilder.Append(" from clearingbranches CB, icc i  ")
                 strBuilder.Append(" left outer join billscontrol c on i.icctype=c.code left outer join users u on i.operator  = u.code   ")

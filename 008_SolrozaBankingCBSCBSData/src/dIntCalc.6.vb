@@ -139,7 +139,7 @@ Partial Public Class dIntCalc
         Try
             ' For a credit co-operative society NPA account, pIntInd7Amt goes to NPAINTEREST
             ' and interestind7 is left untouched. In every other case it goes to interestind7.
-            If getBankNature() = BankNature.CreditCoOperativeSociety _
+            If getBankNature() = BankNatureEnum.CreditCoOperativeSociety _
             And pNPAAc = True Then
                 sql.Append("update accountmaster set drinterest=" & pDrIntAmt & ",crinterest=" & pCrIntAmt & _
                            ",penalinterest=" & pPenalIntAmt & ",agclginterest=" & pAgClgIntAmt & _
@@ -160,7 +160,7 @@ Partial Public Class dIntCalc
             sql.Append(",PenalInterestInd7 =" & pPenalInd7Amt)
 
             ' Silent interest for non-scheduled banks
-            If getBankNature() = BankNature.NonScheduledBanks Then
+            If getBankNature() = BankNatureEnum.NonScheduledBanks Then
                 sql.Append(",silentinterest =" & pSilentInt)
             End If
             If pDrIntApplyDate = Date.MinValue Then

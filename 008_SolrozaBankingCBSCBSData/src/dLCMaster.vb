@@ -610,7 +610,7 @@ LBL_COMMIT:
                 If pModuleId = LC_Module_Type.LC_Account_Open Then
                     ' Authorising an opening makes the whole Amount available as RemAmount.
                     dtMain.Rows(0).Item("RemAmount") = dtMain.Rows(0).Item("Amount")
-                    If getBankNature() = BankNature.InternetBanking Then
+                    If getBankNature() = BankNatureEnum.InternetBanking Then
                         dtMain.Rows(0).Item("FDACno") = dtMain.Rows(0).Item("FDAcno")
                     End If
                 End If
@@ -634,7 +634,7 @@ LBL_COMMIT:
                 ' Limits move only for credits whose LimitType is Separate, and never when the
                 ' bank nature is CoopBank. Open passes Amount, Amendment passes DiffAmount, and
                 ' Payment and Retirement pass minus Amount.
-                If Val(dtMain.Rows(0).Item("LimitType").ToString) = LimitTypeEnum.Separate AndAlso Not getBankNature() = BankNature.CooperativeBank Then
+                If Val(dtMain.Rows(0).Item("LimitType").ToString) = LimitTypeEnum.Separate AndAlso Not getBankNature() = BankNatureEnum.CoOperativeBank Then
                     If Not pModuleId = LC_Module_Type.Retirement Then
                         If pModuleId = LC_Module_Type.LC_Account_Open Then
                             If Not UpdateCBSLimit(pLcNo, dtMain.Rows(0).Item("LimitAc"), dtMain.Rows(0).Item("LIMITNO"), Val(dtMain.Rows(0).Item("Amount").ToString), 1, LC_Module_Type.LC_Account_Open) Then GoTo cmdRollback
@@ -777,7 +777,7 @@ cmdRollback:
 
             ' CoopBank takes the full limit amount from dLimitAccount; other banks take the
             ' available LC limit from dGuaranteeLimit.
-            If getBankNature() = BankNature.CooperativeBank Then
+            If getBankNature() = BankNatureEnum.CoOperativeBank Then
                 objLimit = New dLimitAccount
                 lngLimit = objLimit.GetLimitAmount(pLimitAcNo, pLimitNo)
             Else

@@ -266,7 +266,7 @@ EmptyDT:        objDT = Nothing
 				Else
 					' Under MICRO_FINANCE_PLUS, TOD rows (TodAtInt = 2) get no grace on the
 					' renewal date; the document renewal date still gets grace.
-					If getBankNature() = BankNature.MICRO_FINANCE_PLUS Then
+					If getBankNature() = BankNatureEnum.MICRO_FINANCE_PLUS Then
 						strCondition1 = " and ((renewaldate is not null  and DATEADD(day," & mGraceDays & ",RenewalDate)>='" & GetDateStringForSQL(dWorkingDate, False) & "' and isnull(TodAtInt,0) <> 2) " & _
 										"or (renewaldate is not null  and RenewalDate>='" & GetDateStringForSQL(dWorkingDate, False) & "' and isnull(TodAtInt,0) = 2)) " & _
 										"  and docrenewaldate is not null and DATEADD(day," & mGraceDays & ",docrenewaldate)>='" & GetDateStringForSQL(dWorkingDate, False) & "'"
@@ -1166,7 +1166,7 @@ EmptyDT:        objDT = Nothing
 			' Nominee banks also apply a fixed cap on existing plus the full new amount. Existing
 			' 450000 plus new 60000 gives 510000, which is over 500000 and fails even when the
 			' share value would cover it.
-			If getBankNature() = BankNature.NomineesBank Then
+			If getBankNature() = BankNatureEnum.NomineesBank Then
 
 				If dcTotalLimitAlowed > dcCustShareVal Or ((dcOpenEndedDepoAmt + dcOpenEndedClosedAmt) + iAmount) > 500000 Then
 					iReturnMsg = "Not Allowed : Nominal Members Loan Limit exceeds."
@@ -1183,7 +1183,7 @@ EmptyDT:        objDT = Nothing
 					' The longer message with share value and available limit is built only when
 					' the BankShortName setting matches this value (case-insensitive) or the bank
 					' nature is MICRO_FINANCE_PLUS.
-					If (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA" OrElse getBankNature() = BankNature.MICRO_FINANCE_PLUS Then
+					If (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA" OrElse getBankNature() = BankNatureEnum.MICRO_FINANCE_PLUS Then
 						If shORCL = 1 Then
 							' The available amount inverts the percent rule. Share 100000 at
 							' SecurePer 50 supports 200000; less existing limits of 150000 leaves
@@ -1344,7 +1344,7 @@ EmptyDT:        objDT = Nothing
 				' Only for MICRO_FINANCE_PLUS. The field-1 value is read as digits, and characters
 				' 5 to 7 of its text give the scheme code. For example 1200450001 gives "004",
 				' which is scheme 4. A scheme of nature "D" makes the result False.
-				If getBankNature() = BankNature.MICRO_FINANCE_PLUS Then
+				If getBankNature() = BankNatureEnum.MICRO_FINANCE_PLUS Then
 					strsql = "select " & GetIsNullForSQL() & "(Valuen,0) as Valuen  from SecurityData sd, SecurityNature sn where sd.SecurityCode=sn.Code and sd.SecurityBaseCode=sn.BaseCode " & _
 									" and sd.acno =" & dblAcno & " and sd.limitnumber = " & intLimitNumber & _
 									" and sd.fieldnumber =1 and sd.status =1"

@@ -117,7 +117,7 @@ Public Class dLockerBranchParameter
             ' later fails.
             mAuto = d.GetNextAutoNo("lockerRentHistory")
 
-            If getBankNature() = Enums.EnumClass.BankNature.UrbanCooperative OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "ZALDEVIA" Then
+            If getBankNature() = Enums.EnumClass.BankNatureEnum.UrbanCooperativeBank OrElse (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "ZALDEVIA" Then
                 strSQL.Append("update locker set rent=" & newRent & " where Upper(lockertype)='" & lockertype.ToUpper.Replace("'", "''") & "' and " & GetIsNullForSQL() & "(status,0) in (0,1,2,7);")
                 strSQL.Append("update lockerAccount set lockerrent= " & newRent & " where Upper(LockerType)='" & lockertype.ToUpper.Replace("'", "''") & "' and " & GetIsNullForSQL() & "(status,0) in (1,2,6,7,9);")
             End If

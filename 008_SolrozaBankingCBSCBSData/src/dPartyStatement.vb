@@ -266,7 +266,7 @@ lblcontinue1:
                     If mGSCBCFA Then
                         strSqlUnion = strSqlUnion + "  and ( m.trndate between '" & GetDateStringForSQL(pFromDate, False) & "' and '" & GetDateStringForSQL(pToDate, False) _
                                             & "' and (m.valuedate is not null)) "
-                    ElseIf getBankNature() = EnumClass.BankNature.SYNOROBank Then
+                    ElseIf getBankNature() = EnumClass.BankNatureEnum.SYNOROBank Then
                         strSqlUnion = strSqlUnion + "  and ( m.trndate between '" & GetDateStringForSQL(pFromDate, False) & "' and '" & GetDateStringForSQL(pToDate, False) _
                                             & "' and (m.valuedate is null" & _
                                             " or (m.valuedate between '" & GetDateStringForSQL(pFromDate, False) & "' and '" & GetDateStringForSQL(pToDate, False) & "' ))) "
@@ -410,7 +410,7 @@ lblcontinue1:
                 mNature = objDBaseParam.GetBankNature
                 ' For SYNOROBank, the date range goes into the title and Text23 and Text24 are
                 ' hidden. Other banks show the two dates in Text3 and Text4.
-                If mNature = EnumClass.BankNature.SYNOROBank Then
+                If mNature = EnumClass.BankNatureEnum.SYNOROBank Then
                     ' mFDate and mTDate are required on this path. CDate(Nothing) gives
                     ' 01-Jan-0001, which would then print as the range.
                     CType(objRptDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = pStrTitle & "Statement Of Accounts Between  " _
@@ -1258,7 +1258,7 @@ lblcontinue1:
 
             ' Totals before the range come from monthlytransactions only. The ZALLETOKar variant
             ' inner-joins RegionDateMst, so days without a region date are left out of its totals.
-            If getBankNature() = EnumClass.BankNature.ZALLETOKar Then
+            If getBankNature() = EnumClass.BankNatureEnum.ZALLETOKar Then
                 strSql = "select " & GetIsNullForSQL() & "(sum(RecPrinciple),0) as tRecPrinciple," &
                 GetIsNullForSQL() & "(sum(RecInterest),0) as tRecInterest," &
                 GetIsNullForSQL() & "(sum(RecPenal),0) as tRecPenal," &
@@ -1702,7 +1702,7 @@ lblcontinue1:
                 objRptDoc.m_Report.Database.Tables(0).SetDataSource(rs)
                 CType(objRptDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("TxtBrName"), TextObject).Text = gStrRepHeader
                 mNature = objDBaseParam.GetBankNature
-                If mNature = EnumClass.BankNature.SYNOROBank Then
+                If mNature = EnumClass.BankNatureEnum.SYNOROBank Then
                     CType(objRptDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = pStrTitle & "Statement Of Accounts Between  " _
                                         & CDate(mFDate).ToString("dd/MMM/yyyy") & " And " & CDate(mTDate).ToString("dd/MMM/yyyy")
                     objRptDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text23").ObjectFormat.EnableSuppress = True

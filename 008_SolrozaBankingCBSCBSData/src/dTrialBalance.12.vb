@@ -181,7 +181,7 @@ Partial Public Class dTrialBalance
 
                                     ' Branch split is never applied for Overseas banks. Those take
                                     ' the single-line path below.
-                                    If bTrialBalForAllBranches = True AndAlso (vBankNature <> BankNature.Overseas) Then
+                                    If bTrialBalForAllBranches = True AndAlso (vBankNature <> BankNatureEnum.Overseas) Then
                                         dSubTotal = 0
                                         ' For the current working date, closing balances come
                                         ' straight from BranchGLPL. When blnBalanceBeforePLInit is
@@ -589,7 +589,7 @@ Partial Public Class dTrialBalance
                     ' branch split, and not a NonScheduledUCB bank. intSubRowCount is reset only
                     ' per group, so 1 means the whole group produced exactly one account line.
                     ' intMainTotalRowCount counts subgroup headings.
-                    If blnCompressed = False AndAlso bTrialBalForAllBranches = False AndAlso (intSubRowCount = 1 Or intMainTotalRowCount = 1) AndAlso vBankNature <> BankNature.NonScheduledUCB Then
+                    If blnCompressed = False AndAlso bTrialBalForAllBranches = False AndAlso (intSubRowCount = 1 Or intMainTotalRowCount = 1) AndAlso vBankNature <> BankNatureEnum.Non_Scheduled_UCB Then
 
                         ' One account line: drop its subgroup heading and the group heading, then
                         ' restyle the account line as a heading. The SrNo values recorded earlier
