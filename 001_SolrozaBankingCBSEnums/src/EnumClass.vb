@@ -1862,10 +1862,6 @@ Public Class EnumClass
         NewRD
     End Enum
 
-    Public Enum ClearVoucherTypeEnum
-        IWCL_CLgRtn
-    End Enum
-
     Public Enum ClgTransTypeEnum
         Unposted
     End Enum
@@ -2645,10 +2641,6 @@ Public Class EnumClass
 
     Public Enum EnumTransactionType
         Deposits
-        TransferCr
-        Int7Effect
-        Withdrawal
-        LockerTrn
     End Enum
 
     Public Enum EnumTransProcess
@@ -4778,18 +4770,9 @@ Public Class EnumClass
         Cleared
     End Enum
 
-    Public Enum TransactionsTypeEnum
-        BookTransfer
-        IntAppl
-        DividendPaid
-    End Enum
-
     Public Enum TransactionType
         ContraCredit
         ContraDebit
-        OutwardClearing
-        TransactionLoanScheduleChequeDeposit
-        LoanRecoveryThroughTransfer
         Returned_At_Clearing
         All
         AllDebit
@@ -4833,9 +4816,6 @@ Public Class EnumClass
         LoanIssueWithMarginDue
         tFreeze
         SystemGenerated
-    End Enum
-
-    Public Enum TransactionTypesEnum
         CardIssueCharges
         ARSInwardCHQReturn
         Cr_Return
@@ -4863,6 +4843,45 @@ Public Class EnumClass
         FDIXO
         BranchTrans
         Commission
+        BookTransfer
+        IntAppl
+        DividendPaid
+        AutoJV
+        ClearingTransfer
+        PayInstruments
+        CashReceipt
+        TransferOutClearing
+        Sundries
+        InterBankCredit
+        CardCTS
+        vDeposit
+        CashPayment
+        LoanInsuranceChg
+        NewLoanLedgerfees
+        AmortiseInterestWithChargeCutting
+        OCCDiffInterest
+        GL_AC_NO_CASH_TRN
+        Debit_PayableAccount
+        Trsf_From_Party_Ac
+        Receipt_By_Cash
+        Utility_Charges
+        Intrabranch
+        Delayed
+        LoanCreationByTransferTrn
+        IWCL_CLgRtn
+        INTEREST_SKIPING_AMOUNT
+        INTEREST_PAID_AMOUNT
+        BankLeadger
+        CBSTransfer
+        PurchaseOfDemandDraft
+        TransferWithdraw
+        OutwardClearing
+        TransactionLoanScheduleChequeDeposit
+        LoanRecoveryThroughTransfer
+        TransferCr
+        Int7Effect
+        Withdrawal
+        LockerTrn
     End Enum
 
     Public Enum TransCodeEnum
@@ -5145,25 +5164,8 @@ Public Class EnumClass
     Public Enum TransTypeEnum
         UnderTakings
         CashDepositToOtherCurrency
-        INTEREST_SKIPING_AMOUNT
-        INTEREST_PAID_AMOUNT
-        Transfer
-        Clearing
-        CashPmt
-        BankLeadger
-        CBSTransfer
         effect
         Cleared
-        Cash
-        PurchaseOfDemandDraft
-        TransferWithdraw
-    End Enum
-
-    Public Enum TransTypesEnum
-        Utility_Charges
-        Cash_Deposit
-        Intrabranch
-        Delayed
     End Enum
 
     Public Enum TrnFDOptionEnum
@@ -5211,29 +5213,8 @@ Public Class EnumClass
         CashCredit
     End Enum
 
-    Public Enum TrnTypeEnum
-        ClearingTransfer
-        PayInstruments
-        CashReceipt
-        TransferOutClearing
-        Sundries
-        InterBankCredit
-        CardCTS
-        vDeposit
-    End Enum
-
-    Public Enum TrnTypesEnum
-        CashPayment
-        LoanInsuranceChg
-        NewLoanLedgerfees
-    End Enum
-
     Public Enum TrueFalseEnum
         Yes
-    End Enum
-
-    Public Enum TrxType
-        GL_AC_NO_CASH_TRN
     End Enum
 
     Public Enum TypeCodeEnum
@@ -5297,14 +5278,6 @@ Public Class EnumClass
 
     Public Enum VoucherTakingModule
         LoanAccount
-    End Enum
-
-    Public Enum VoucherTransactionTypeEnum
-        LoanCreationByTransferTrn
-    End Enum
-
-    Public Enum VoucherTransactionTypesEnum
-        Transfer
     End Enum
 
     Public Enum VoucherTypeEnum
@@ -6425,12 +6398,6 @@ Public Class EnumClass
         OBCParty
     End Enum
 
-    Public Enum DBTrnTypeEnum
-        Debit_PayableAccount
-        Trsf_From_Party_Ac
-        Receipt_By_Cash
-    End Enum
-
     Public Enum ProvisionBase
         Interest
         UnSecurity
@@ -6500,11 +6467,6 @@ Public Class EnumClass
         NPA2
     End Enum
 
-    Public Enum TrnTypes
-        AmortiseInterestWithChargeCutting
-        OCCDiffInterest
-    End Enum
-
     Public Enum eValidationMode
         WithKey
         ForDelete
@@ -6538,20 +6500,12 @@ Public Class EnumClass
         dorroVan
     End Enum
 
-    Public Enum TransType
-        Contra
-    End Enum
-
     Public Enum enumUserTypes
         IBBank
     End Enum
 
     Public Enum enumEBankAvailability
         Allowed
-    End Enum
-
-    Public Enum enuTransactionType
-        AutoJV
     End Enum
 
     Public Enum LimitProcessAgainst

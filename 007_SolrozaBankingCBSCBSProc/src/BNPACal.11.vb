@@ -44,7 +44,7 @@ Partial Public Class bNpaCal
                 If mIntNPAReceivableAcNo > 0.0# And mIntIndAcno > 0 Then
                     If mIntIndAcno > 0 Then
                         .AcNo = mIntIndAcno : .BranchCode = gBranchCode(pAcno) : .AcType = gAccountType(.AcNo)
-                        .CrDr = TransactionNatureEnum.Debit : .TrnType = TransType.Contra
+                        .CrDr = TransactionNatureEnum.Debit : .TrnType = TransactionTypeEnum.Contra
                         .VoucherType = VoucherTypesEnum.DebitVoucher : .VoucherTakenFrom = ModuleTypesEnum.Advances
                         ' Debit on the indicated interest account and credit on the receivable
                         ' account, same amount, so the contra pair balances.
@@ -57,7 +57,7 @@ Partial Public Class bNpaCal
                         ' The credit leg reuses the same voucher object, so branch, voucher type,
                         ' operator, supervisor, nodes, authorisation and currency values carry
                         ' over from the debit leg; only the fields set here change.
-                        .AcNo = mIntNPAReceivableAcNo : .AcType = gAccountType(.AcNo) : .CrDr = TransactionNatureEnum.Credit : .TrnType = TransType.Contra : .Amount = pIntInd3Amt
+                        .AcNo = mIntNPAReceivableAcNo : .AcType = gAccountType(.AcNo) : .CrDr = TransactionNatureEnum.Credit : .TrnType = TransactionTypeEnum.Contra : .Amount = pIntInd3Amt
                         .TrnProcessType = TransProcessEnum.TransferTransactionOpr : .Particulars = "Receivable Interest Reversed Against Party A/c# " & pAcno
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                     End If

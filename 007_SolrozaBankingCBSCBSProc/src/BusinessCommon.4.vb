@@ -95,7 +95,7 @@ Partial Public Class BusinessCommon
                                     Else
                                         .CrDr = TransactionNatureEnum.Debit
                                     End If
-                                    .TrnType = TransactionTypesEnum.Charges
+                                    .TrnType = TransactionTypeEnum.Charges
                                     .Amount = decAmount
                                     If objChgDetails.ChargesType = 1 Then
                                         .Particulars = "Insurance Charges"
@@ -157,7 +157,7 @@ Partial Public Class BusinessCommon
                                 .AcNo = pobjDaily.AcNo
                                 .CrDr = pobjDaily.CrDr
                                 If objChgDetails.ChargesType = 1 Then
-                                    .TrnType = TrnTypesEnum.LoanInsuranceChg
+                                    .TrnType = TransactionTypeEnum.LoanInsuranceChg
                                 Else
                                     .TrnType = TransactionTypeEnum.LoanCharges
                                 End If

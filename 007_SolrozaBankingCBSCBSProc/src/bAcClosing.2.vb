@@ -66,7 +66,7 @@ Partial Public Class bAcClosing
                                                 .Amount = Math.Abs(pAmount) + ClosingCharges
                                                 .CrDr = EnumClass.TransactionNatureEnum.Credit
                                                 .Particulars = ""
-                                                .TrnType = EnumClass.TrnTypeEnum.ClearingTransfer
+                                                .TrnType = EnumClass.TransactionTypeEnum.ClearingTransfer
                                                 .OperatorID = pOpr
                                                 .Supervisor = pOpr
                                                 .EntryTime = TimeOfDay

@@ -398,7 +398,7 @@ Public Class bAccountCardPrintDtl
                         .AcNo = lngPlAcNo
                         .CrDr = TransactionNatureEnum.Crdr
                         .Amount = crChgAmt
-                        .TrnType = TransactionTypesEnum.CardIssueCharges
+                        .TrnType = TransactionTypeEnum.CardIssueCharges
                         .BranchCode = lgBranchId
                         .OperatorID = pSuper
                         .Supervisor = lgOpr

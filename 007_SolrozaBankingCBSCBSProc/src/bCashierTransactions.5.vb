@@ -238,7 +238,7 @@ Partial Public Class bCashierTransactions
                 .Amount = pAmount
                 .CrDr = TransactionNatureEnum.Credit
                 .VoucherTakenFrom = ModuleTypesEnum.DepositModule
-                .TrnType = Enums.EnumClass.TransTypesEnum.Utility_Charges
+                .TrnType = Enums.EnumClass.TransactionTypeEnum.Utility_Charges
                 .Particulars = "Utility Charges Voucher Against Trans# " & pAuto
                 .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
                 .TrnProcessType = TransProcessEnum.Operational
@@ -253,7 +253,7 @@ Partial Public Class bCashierTransactions
                 .AuthorisationTime = System.DateTime.Now
                 .ScrollID = pScrollID
                 .TDBatchNumber = pTDBatchNumber
-                If .TrnType = TransTypesEnum.Cash_Deposit Then .ScrollID = 0
+                If .TrnType = TransactionTypeEnum.Cash_Deposit Then .ScrollID = 0
                 ' The voucher is inserted as a new record. Any failure is rethrown wrapped
                 ' with this procedure and module name.
                 .InsertUpdateRecord(DataUpdateEnum.Insert)

@@ -107,7 +107,7 @@ Partial Public Class bChargeCalc
                                 lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc")
                             End If
                             Call sSaveDailyTrn(lPLAmount, EnumClass.TransactionNatureEnum.Credit, lChgVoucher, vAmtPL, _
-                                            TransactionTypesEnum.Charges, _
+                                            TransactionTypeEnum.Charges, _
                                             vPLAcBrCode, vCrTrn, lTransCount, mScrollNo)
                         End If
 
@@ -151,7 +151,7 @@ Partial Public Class bChargeCalc
 
                             If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
                                       EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
-                                      TransactionTypesEnum.Charges, _
+                                      TransactionTypeEnum.Charges, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                                 Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                                 If Not pGenerateSingleVoucherForPL Then
@@ -159,7 +159,7 @@ Partial Public Class bChargeCalc
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
                                         If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, _
                                         CDbl(drMain.Item("PLAcNo")), _
-                                        TransactionTypesEnum.Charges, _
+                                        TransactionTypeEnum.Charges, _
                                         vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
 
                                             'Update sp_charges_Applay_ac_with_zero_bal
@@ -200,7 +200,7 @@ Partial Public Class bChargeCalc
 
                             If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
                                           EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
-                                          TransactionTypesEnum.Charges, _
+                                          TransactionTypeEnum.Charges, _
                                           vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                                 Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), lAmtSchd, drMain.Item("FinalApplChg"), lAmtSchd, 0)
                                 If Not pGenerateSingleVoucherForPL Then
@@ -208,7 +208,7 @@ Partial Public Class bChargeCalc
                                         lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
                                         If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, _
                                         CDbl(drMain.Item("PLAcNo")), _
-                                        TransactionTypesEnum.Charges, _
+                                        TransactionTypeEnum.Charges, _
                                         vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
 
                                             'Update sp_charges_Applay_ac_with_zero_bal
@@ -240,13 +240,13 @@ Partial Public Class bChargeCalc
                     Else
                         If sSaveDailyTrn(drMain.Item("FinalApplChg"), _
                                       EnumClass.TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("Acno"), _
-                                      TransactionTypesEnum.Charges, _
+                                      TransactionTypeEnum.Charges, _
                                       vPLAcBrCode, vCrTrn, lTransCount, mScrollNo, lDTAuto, mServiceTaxNote, mServiceTaxApplAmount) Then
                             Call AddRecToIncomeLekage(1, vPLAcBrCode, ApplyDate, CInt(lDTAuto), CLng(Val(drMain.Item("AcNo") & "")), CLng(Val(drMain.Item("PLAcNo") & "")), TransactionNatureEnum.Debit, lChgVoucher, drMain.Item("ChargesNo"), drMain.Item("PatternNo"), drMain.Item("SubPatternNo"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), drMain.Item("FinalApplChg"), 0)
                             If Not pGenerateSingleVoucherForPL Then
                                 If drMain.Item("PLAcNo") > 0 Then
                                     lChgVoucher = "Cr PL for chg.type " & drMain.Item("ChargeDesc") & " For A/c " & drMain.Item("ACNo")
-                                    If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, CDbl(drMain.Item("PLAcNo")), TransactionTypesEnum.Charges, vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
+                                    If sSaveDailyTrn(drMain.Item("FinalApplChg"), EnumClass.TransactionNatureEnum.Credit, lChgVoucher, CDbl(drMain.Item("PLAcNo")), TransactionTypeEnum.Charges, vPLAcBrCode, vCrTrn, lTransCount, mScrollNo) Then
 
                                         'Update sp_charges_Applay_ac_with_zero_bal
                                         lOnholdAmountForZeroBalSpecialAc = lAcMast.GetClearBalance(drMain.Item("AcNo"))
@@ -277,7 +277,7 @@ Partial Public Class bChargeCalc
                         lChgVoucher = "Cr PL for chg.type Min. Balance Calc Special "
                     End If
                     Call sSaveDailyTrn(lPLAmount, EnumClass.TransactionNatureEnum.Credit, lChgVoucher, vAmtPL, _
-                                    TransactionTypesEnum.Charges, _
+                                    TransactionTypeEnum.Charges, _
                                     vPLAcBrCode, vCrTrn, lTransCount, mScrollNo)
                 End If
             End If

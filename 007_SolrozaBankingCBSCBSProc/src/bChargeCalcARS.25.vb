@@ -262,7 +262,7 @@ Partial Public Class bChargeCalcARS
                                             If objDaily.CrDr = TransactionNatureEnum.InclinationDebit And objDaily.VoucherType = VoucherTypesEnum.NEFT Or _
                                                 objDaily.VoucherType = VoucherTypesEnum.RTGS Or _
                                                 objDaily.VoucherTakenFrom = ModuleTypesEnum.CHequeTransaction Or _
-                                                objDaily.CrDr = TransactionNatureEnum.OtherDebit And objDaily.TrnType = TransactionTypesEnum.ARSInwardCHQReturn Then
+                                                objDaily.CrDr = TransactionNatureEnum.OtherDebit And objDaily.TrnType = TransactionTypeEnum.ARSInwardCHQReturn Then
                                             Else
                                                 objDaily.ErrorStr = objDaily.ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0342") & "|"
                                                 IsValidForChargesNew = False

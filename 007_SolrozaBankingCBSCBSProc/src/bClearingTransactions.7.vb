@@ -478,7 +478,7 @@ Partial Public Class bClearingTransactions
                         .VoucherType = VoucherTypesEnum.RDInstlReversal
                     End If
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingReturn
-                    .TrnType = TransactionTypesEnum.Cr_Return
+                    .TrnType = TransactionTypeEnum.Cr_Return
                     .CrDr = TransactionNatureEnum.Debit
                     .ChequeDate = ChequeDate
                     .ChequeNumber = ChequeNumber

@@ -441,7 +441,7 @@ Public Class bCommemoStockLost
                 .AcNo = dblDrAcNo
                 .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                 .Amount = pAmt
-                .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
+                .TrnType = Enums.EnumClass.TransactionTypeEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 ' The supervisor passed to Pass is used as both operator and supervisor on each
                 ' voucher leg.
@@ -475,7 +475,7 @@ Public Class bCommemoStockLost
                 .AcNo = dblCrAcNo
                 .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                 .Amount = pAmt
-                .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
+                .TrnType = Enums.EnumClass.TransactionTypeEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
                 .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
@@ -517,7 +517,7 @@ Public Class bCommemoStockLost
                 .AcNo = dblDrAcNo
                 .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                 .Amount = pAmt
-                .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
+                .TrnType = Enums.EnumClass.TransactionTypeEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
                 .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry
@@ -543,7 +543,7 @@ Public Class bCommemoStockLost
                 .AcNo = dblCrAcNo
                 .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                 .Amount = pAmt
-                .TrnType = Enums.EnumClass.TransactionTypesEnum.GeneralTransaction
+                .TrnType = Enums.EnumClass.TransactionTypeEnum.GeneralTransaction
                 .OperatorID = lgOpr
                 .Supervisor = lgOpr
                 .TrnProcessType = Enums.EnumClass.TransProcessEnum.Entry

@@ -1087,7 +1087,7 @@ Public Class bDailyDepositTransaction
 				If IsForAgentEntry Then
 					.AcNo = dblCollectionAccount
 					.CrDr = TransactionNatureEnum.AgentCredit
-					.TrnType = TransactionTypesEnum.InterBranch
+					.TrnType = TransactionTypeEnum.InterBranch
 					.TrnDate = FetchWorkingDate(pBranchCode)
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 					.VoucherType = VoucherTypesEnum.VchrDailyDeposit
@@ -1122,7 +1122,7 @@ Public Class bDailyDepositTransaction
 					If lblnPass Then
 						.AcNo = pPartyAc
 						.CrDr = TransactionNatureEnum.CashCredit
-						.TrnType = TransactionTypesEnum.InterBranch
+						.TrnType = TransactionTypeEnum.InterBranch
 						.TrnDate = FetchWorkingDate(pBranchCode)
 						.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 						.VoucherType = VoucherTypesEnum.VchrDailyDeposit
@@ -1185,7 +1185,7 @@ Public Class bDailyDepositTransaction
 						.AcNo = mDayAgent.CollectionAccount
 					End If
 					.CrDr = TransactionNatureEnum.AgentCredit
-					.TrnType = TransactionTypesEnum.InterBranch
+					.TrnType = TransactionTypeEnum.InterBranch
 					.TrnDate = FetchWorkingDate(pBranchCode)
 					' An unset Date equals Nothing in Visual Basic, so an omitted value date falls
 					' back to the transaction date.
@@ -1224,7 +1224,7 @@ Public Class bDailyDepositTransaction
 					If lblnPass Then
 						.AcNo = pPartyAc
 						.CrDr = TransactionNatureEnum.CashCredit
-						.TrnType = TransactionTypesEnum.InterBranch
+						.TrnType = TransactionTypeEnum.InterBranch
 						.TrnDate = FetchWorkingDate(pBranchCode)
 						If pValueDate = Nothing Then
 							.ValueDate = .TrnDate
@@ -1282,7 +1282,7 @@ Public Class bDailyDepositTransaction
 				If lblnPass Then
 					.AcNo = pPartyAc
 					.CrDr = pCrDr
-					.TrnType = TransactionTypesEnum.InterBranch
+					.TrnType = TransactionTypeEnum.InterBranch
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 					.VoucherType = VoucherTypesEnum.JournalVoucherCredit
@@ -1332,7 +1332,7 @@ Public Class bDailyDepositTransaction
 			With mDailyTrn
 				.AcNo = pAcNo
 				.CrDr = pCrDr
-				.TrnType = TransactionTypesEnum.InterBranch
+				.TrnType = TransactionTypeEnum.InterBranch
 				.TrnDate = pTrnDate
 				.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 				.VoucherType = VoucherTypesEnum.JournalVoucherCredit
@@ -1377,7 +1377,7 @@ Public Class bDailyDepositTransaction
 					.AcNo = pPartyAc
 					.DepositNumber = 1
 					.CrDr = TransactionNatureEnum.CashCredit
-					.TrnType = TransactionTypesEnum.InterBranch
+					.TrnType = TransactionTypeEnum.InterBranch
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 					.VoucherType = VoucherTypesEnum.VchrDailyDepCommSecAcnoCr
@@ -2768,7 +2768,7 @@ Public Class bDailyDepositTransaction
 				If lblnPass Then
 					.AcNo = pPartyAc
 					.CrDr = pCrDr
-					.TrnType = TransactionTypesEnum.InterBranch
+					.TrnType = TransactionTypeEnum.InterBranch
 					.TrnDate = pTrnDate
 					.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 					.VoucherType = VoucherTypesEnum.JournalVoucherCredit
@@ -2793,7 +2793,7 @@ Public Class bDailyDepositTransaction
 							If pLienAmount <> 0 Then
 								.AcNo = pAgentAcno
 								.CrDr = TransactionNatureEnum.CashCredit
-								.TrnType = TransactionTypesEnum.InterBranch
+								.TrnType = TransactionTypeEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 								.VoucherType = VoucherTypesEnum.JournalVoucherCredit
@@ -2818,7 +2818,7 @@ Public Class bDailyDepositTransaction
 							If pComm1Amt <> 0 Then
 								.AcNo = pAgentAcno
 								.CrDr = TransactionNatureEnum.CashCredit
-								.TrnType = TransactionTypesEnum.InterBranch
+								.TrnType = TransactionTypeEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 								.VoucherType = VoucherTypesEnum.JournalVoucherCredit
@@ -2844,7 +2844,7 @@ Public Class bDailyDepositTransaction
 							If pComm2Amt <> 0 Then
 								.AcNo = pAgentAcno
 								.CrDr = TransactionNatureEnum.CashCredit
-								.TrnType = TransactionTypesEnum.InterBranch
+								.TrnType = TransactionTypeEnum.InterBranch
 								.TrnDate = pTrnDate
 								.VoucherTakenFrom = ModuleTypesEnum.enmDaily
 								.VoucherType = VoucherTypesEnum.JournalVoucherCredit

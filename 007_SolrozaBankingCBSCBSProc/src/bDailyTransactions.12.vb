@@ -546,7 +546,7 @@ Partial Public Class bDailyTransactions
                 .Amount = CDec(pAmount)
                 .CrDr = EnumClass.TransactionNatureEnum.Credit
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Utility
-                .TrnType = EnumClass.TrnTypeEnum.PayInstruments
+                .TrnType = EnumClass.TransactionTypeEnum.PayInstruments
 
                 ' For transaction 1234 the particulars read "Utility Charges Voucher Against
                 ' Trans# 1234".
@@ -564,7 +564,7 @@ Partial Public Class bDailyTransactions
                 .AuthorisationTime = DateTime.Now
                 .ScrollID = ScrollID
                 .TDBatchNumber = TDBatchNumber
-                If .TrnType = EnumClass.TrnTypeEnum.CashReceipt Then
+                If .TrnType = EnumClass.TransactionTypeEnum.CashReceipt Then
                     .ScrollID = 0
                 End If
 

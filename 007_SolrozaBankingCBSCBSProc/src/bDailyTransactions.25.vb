@@ -141,7 +141,7 @@ Partial Public Class bDailyTransactions
                     CrDr = EnumClass.TransactionNatureEnum.DrLocalAcs
                     BranchCode = lgBranchCode
                     TrnDate = vTrnDate
-                    TrnType = EnumClass.TransactionTypesEnum.Other
+                    TrnType = EnumClass.TransactionTypeEnum.Other
                     Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0368"), dblCrAcno, lgTakeFromAcill)
                     TrnProcessType = EnumClass.TransProcessEnum.CBSGenerated
                     SystemGenerated = EnumClass.SystemGeneratedEnum.SystemGenerated
@@ -199,7 +199,7 @@ Partial Public Class bDailyTransactions
                     AcNo = dblCrAcno
                     Amount = lgFundSweepChgs
                     CrDr = EnumClass.TransactionNatureEnum.DrLocalAcs
-                    TrnType = EnumClass.TransactionTypesEnum.Other
+                    TrnType = EnumClass.TransactionTypeEnum.Other
                     Particulars = GetBusinessMessage(BusinessResource.TransResource, "Trn0374")
                     TrnProcessType = EnumClass.TransProcessEnum.CBSGenerated
                     If InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then

@@ -89,7 +89,7 @@ Partial Public Class bDailyTransactions
                 ' The first leg takes the opposite nature to the second leg at the bottom, so the
                 ' two rows balance.
                 Me.CrDr = IIf(crDrFlag = 1, EnumClass.TransactionNatureEnum.DEBIT, EnumClass.TransactionNatureEnum.CREDIT)
-                Me.TrnType = EnumClass.TransTypeEnum.INTEREST_SKIPING_AMOUNT
+                Me.TrnType = EnumClass.TransactionTypeEnum.INTEREST_SKIPING_AMOUNT
                 Me.Amount = Math.Abs(crTrnAmt)
                 Me.OperatorID = lgOpr
                 Me.EntryNode = lgEntryNode
@@ -260,7 +260,7 @@ Partial Public Class bDailyTransactions
             BranchCode = lgBranchId
             TrnDate = vrWorkDate
             CrDr = CBS.Enums.EnumClass.TransactionNatureEnum.DEBIT
-            TrnType = CBS.Enums.EnumClass.TransTypeEnum.INTEREST_SKIPING_AMOUNT
+            TrnType = CBS.Enums.EnumClass.TransactionTypeEnum.INTEREST_SKIPING_AMOUNT
 
             Amount = Math.Abs(crTrnAmt)
             OperatorID = lgOpr
@@ -310,7 +310,7 @@ Partial Public Class bDailyTransactions
             TrnDate = vrWorkDate
             VoucherType = CBS.Enums.EnumClass.VoucherTypesEnum.ROI_PRINCIPAL
             CrDr = CBS.Enums.EnumClass.TransactionNatureEnum.DEBIT
-            TrnType = CBS.Enums.EnumClass.TransTypeEnum.INTEREST_PAID_AMOUNT
+            TrnType = CBS.Enums.EnumClass.TransactionTypeEnum.INTEREST_PAID_AMOUNT
             Authorised = CBS.Enums.EnumClass.AuthorisedEnum.Authorised
             SystemGenerated = CBS.Enums.EnumClass.SystemGeneratedEnum.SystemGenerated
             TrnProcessType = CBS.Enums.EnumClass.TransProcessEnum.AUTHORISATION
@@ -343,7 +343,7 @@ Partial Public Class bDailyTransactions
             '----Reinsert the record with type  -type 1
             ' with status (spl tran table)-1
 
-            TrnType = CBS.Enums.EnumClass.TransTypeEnum.INTEREST_SKIPING_AMOUNT 'type1
+            TrnType = CBS.Enums.EnumClass.TransactionTypeEnum.INTEREST_SKIPING_AMOUNT 'type1
 
             ' The credit leg is posted only when an interest paid account was found.
             If (intPaidAcno > 0) Then
@@ -450,7 +450,7 @@ Partial Public Class bDailyTransactions
                 Me.BranchCode = lgBranchId
                 Me.TrnDate = vrWorkDate
                 Me.CrDr = CBS.Enums.EnumClass.TransactionNatureEnum.DEBIT
-                Me.TrnType = CBS.Enums.EnumClass.TransTypeEnum.INTEREST_SKIPING_AMOUNT
+                Me.TrnType = CBS.Enums.EnumClass.TransactionTypeEnum.INTEREST_SKIPING_AMOUNT
                 Me.Amount = crTrnAmt
                 Me.OperatorID = lgOpr
                 Me.EntryNode = lgEntryNode

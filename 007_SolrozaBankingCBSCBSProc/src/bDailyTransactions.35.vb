@@ -354,7 +354,7 @@ Partial Public Class bDailyTransactions
                 mvarScrollID = 0
             End If
 
-            mvarTrnType = TransTypeEnum.Transfer
+            mvarTrnType = TransactionTypeEnum.Transfer
             mvarTDBatchNumber = pTDBatchNo
             mvarVoucherType = pintVchTp
             mvarVoucherTakenFrom = pintVchTakenFr
@@ -417,15 +417,15 @@ Partial Public Class bDailyTransactions
                     mvarCrDr = pCrDr
                 End If
                 If mvarCrDr = TransactionNatureEnum.TransferDebit Or mvarCrDr = TransactionNatureEnum.TransferCredit Then
-                    mvarTrnType = TransTypeEnum.Transfer
+                    mvarTrnType = TransactionTypeEnum.Transfer
                 End If
 
                 If mvarCrDr = TransactionNatureEnum.ClearingDebit Or mvarCrDr = TransactionNatureEnum.ClearingCredit Then
-                    mvarTrnType = TransTypeEnum.Clearing
+                    mvarTrnType = TransactionTypeEnum.CLEARING
                 End If
 
                 If mvarCrDr = TransactionNatureEnum.Debit Or mvarCrDr = TransactionNatureEnum.Credit Then
-                    mvarTrnType = TransTypeEnum.CashPmt
+                    mvarTrnType = TransactionTypeEnum.CashPayment
                 End If
 
                 mvarAmount = pcrCurrencyAmt
@@ -530,7 +530,7 @@ Partial Public Class bDailyTransactions
             mvarDepositNumber = 0
             mvarCurrencyCode = gAcCurrency(mvarAcNo)
             mvarCrDr = pCrDr
-            mvarTrnType = EnumClass.TransTypeEnum.CashPmt
+            mvarTrnType = EnumClass.TransactionTypeEnum.CashPayment
             mvarAuthorised = EnumClass.YesNoEnum.Yes
             mvarStatus = 0
             mvarEntryNode = pEntryNode

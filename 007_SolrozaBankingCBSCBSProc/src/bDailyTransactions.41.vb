@@ -462,7 +462,7 @@ Partial Public Class bDailyTransactions
                                 If ExcessInterest > RemainAmt + mvarTaxAmount Then
                                     mvarAmount = ExcessInterest - (mvarTaxAmount + RemainAmt)
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
                                     mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
@@ -567,7 +567,7 @@ Partial Public Class bDailyTransactions
                                     mvarAmount = mvarInterestDebitToPayable
                                 End If
                                 mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                 mvarAcNo = mAcNo
                                 mvarDepositNumber = mDepositNumber
                                 mvarVoucherType = EnumClass.VoucherTypesEnum.JournalVoucher
@@ -679,7 +679,7 @@ Partial Public Class bDailyTransactions
                                 If Not mvarAmount = 0 Then
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     Else
                                         mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     End If
@@ -697,7 +697,7 @@ Partial Public Class bDailyTransactions
                                 If Not mvarAmount = 0 And mvarAmount < ExcessInterest And Not ExcessInterest = 0 Then
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
-                                        mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                        mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     Else
                                         mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                                     End If
@@ -793,7 +793,7 @@ Partial Public Class bDailyTransactions
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarAcNo = mAcNo
                         mvarDepositNumber = mDepositNumber
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                        mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         mvarVoucherType = mAccountType
                         ' mCashParticulars is empty unless a premature narration was saved above,
@@ -807,7 +807,7 @@ Partial Public Class bDailyTransactions
 
                     'Credit Interest Paid to Deposit A/c from Interest A/c TDSPayableInd
                     If Not mvarInterestCreditToAccount = 0 Then
-                        mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                        mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                         mvarCrDr = EnumClass.TransactionNatureEnum.TransferCredit
                         mvarAmount = mvarInterestCreditToAccount
                         mvarAuto = 0
@@ -837,9 +837,9 @@ Partial Public Class bDailyTransactions
                         'Checks if Accrued Interest is equal to Interest Paid
                         If .InterestAmount > .InterestPaid And myAccount.DepositMaster.PreMatureInterest < .InterestPaid And .IsPreMature Then
                             If _BankNature = EnumClass.BankNatureEnum.Bank Then
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttInterestPayment
+                                mvarTrnType = EnumClass.TransactionTypeEnum.ttInterestPayment
                             Else
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttInterestPayment
+                                mvarTrnType = EnumClass.TransactionTypeEnum.ttInterestPayment
                             End If
                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                         Else
@@ -881,7 +881,7 @@ Partial Public Class bDailyTransactions
                             mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                             ' A narration type from the previous leg is kept, so the PL leg stays
                             ' a narration on the deposit.
-                            If mvarTrnType <> EnumClass.TransactionTypesEnum.ttNarration Then
+                            If mvarTrnType <> EnumClass.TransactionTypeEnum.ttNarration Then
                                 mvarTrnType = EnumClass.TransactionTypeEnum.Transfer
                             End If
                             mvarParticulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0289"), CStr(mAcNo), CStr(mDepositNumber))
@@ -1208,9 +1208,9 @@ SkipInterestToPL:
                                 ' For closing, the full excess is credited to the deposit as a
                                 ' narration whichever account setup applies.
                                 If Not mInterestPayableAcno = 0 And Not mInterestPayableAcno = mOdInterestAcNo Then
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                 Else
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                 End If
                                 mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             Else
@@ -1230,7 +1230,7 @@ SkipInterestToPL:
                                 mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                                 mvarAcNo = mAcNo
-                                mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                 mvarDepositNumber = mDepositNumber
                                 mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                             End If
@@ -1253,7 +1253,7 @@ SkipInterestToPL:
                                         mvarAmount = ExcessInterest
                                     End If
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
@@ -1275,7 +1275,7 @@ SkipInterestToPL:
 
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -1285,7 +1285,7 @@ SkipInterestToPL:
 
                                     mvarAcNo = mAcNo
                                     mvarDepositNumber = mDepositNumber
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
@@ -1298,7 +1298,7 @@ SkipInterestToPL:
                                         mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                     End If
                                     mvarAcNo = mAcNo
-                                    mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                                    mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                                     mvarDepositNumber = mDepositNumber
                                     mvarCrDr = EnumClass.TransactionNatureEnum.TransferDebit
                                     If mvarAmount <> 0 Then
@@ -1520,7 +1520,7 @@ SkipInterestToPL:
 
                             mvarAcNo = mAcNo : mvarDepositNumber = mDepositNumber
                             mvarAcType = CShort(Me(mAcNo))
-                            mvarTrnType = EnumClass.TransactionTypesEnum.ttNarration
+                            mvarTrnType = EnumClass.TransactionTypeEnum.ttNarration
                             mOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                         End If
                     End If

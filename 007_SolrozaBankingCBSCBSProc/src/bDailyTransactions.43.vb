@@ -51,7 +51,7 @@ Partial Public Class bDailyTransactions
                 .ChequeNumber = 0
                 .ChequeDate = mvarTrnDate
                 .CrDr = EnumClass.TransactionNatureEnum.Debit
-                .TrnType = EnumClass.TransTypesEnum.Intrabranch
+                .TrnType = EnumClass.TransactionTypeEnum.Intrabranch
                 .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CashModule
                 .OperatorID = mvarOperator
@@ -143,7 +143,7 @@ Partial Public Class bDailyTransactions
                     .TrnDate = mvarTrnDate
                     .Amount = cpcsObj.MarginAmount
                     .CrDr = EnumClass.TransactionNatureEnum.Debit
-                    .TrnType = EnumClass.TransTypesEnum.Intrabranch
+                    .TrnType = EnumClass.TransactionTypeEnum.Intrabranch
                     .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSModule
                     ' Postings record the supervisor as operator, while the validation methods use
@@ -235,7 +235,7 @@ Partial Public Class bDailyTransactions
                     .TrnDate = mvarTrnDate
                     .Amount = interestCalAmount
                     .CrDr = EnumClass.TransactionNatureEnum.Debit
-                    .TrnType = EnumClass.TransTypesEnum.Intrabranch
+                    .TrnType = EnumClass.TransactionTypeEnum.Intrabranch
                     .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                     .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CPCSModule
                     .OperatorID = mvarSupervisor
@@ -355,12 +355,12 @@ Partial Public Class bDailyTransactions
                 .TrnDate = mvarTrnDate
                 .Amount = mvarTrnCharges
                 .CrDr = EnumClass.TransactionNatureEnum.Debit
-                .TrnType = EnumClass.TransTypesEnum.Intrabranch
+                .TrnType = EnumClass.TransactionTypeEnum.Intrabranch
                 .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                 ' Base type 5 posts as a delayed charges voucher. Any other value posts as an
                 ' intrabranch cash payment.
                 If pBaseType = 5 Then
-                    .TrnType = EnumClass.TransTypesEnum.Delayed
+                    .TrnType = EnumClass.TransactionTypeEnum.Delayed
                     .VoucherType = EnumClass.VoucherTypesEnum.Charges
                 End If
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ECSTransationModule
@@ -459,7 +459,7 @@ Partial Public Class bDailyTransactions
                 .ChequeNumber = 0
                 .ChequeDate = mvarTrnDate
                 .CrDr = EnumClass.TransactionNatureEnum.Debit
-                .TrnType = EnumClass.TransTypesEnum.Intrabranch
+                .TrnType = EnumClass.TransactionTypeEnum.Intrabranch
                 .VoucherType = EnumClass.VoucherTypesEnum.CashPayment
                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CashModule
                 .OperatorID = mvarOperator

@@ -143,7 +143,7 @@ Partial Public Class bDailyTransactions
                     .Amount = pAmount
                     .AcNo = pDebitAcNo
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TransTypeEnum.BankLeadger
+                    .TrnType = TransactionTypeEnum.BankLeadger
                     .TrnProcessType = TransProcessEnum.BackDated
                     .VoucherTakenFrom = pVoucherTakenFrom
                     .VoucherType = VoucherTypesEnum.BackDatedVoucherType
@@ -359,7 +359,7 @@ Partial Public Class bDailyTransactions
                 .AcNo = lngMainAcNo
                 .DepositNumber = Accounts.DepositMaster.DepositNumber
                 .CrDr = TransactionNatureEnum.Debit
-                .TrnType = TransTypeEnum.BankLeadger
+                .TrnType = TransactionTypeEnum.BankLeadger
                 .TrnProcessType = TransProcessEnum.BackDated
                 .VoucherTakenFrom = ModuleTypesEnum.Branch
                 .VoucherType = VoucherTypesEnum.DailyDepositIntRevBackDated

@@ -45,7 +45,7 @@ Partial Public Class bDailyTransactions
                 .AcNo = mvarAcNo
                 .DepositNumber = Accounts.DepositMaster.DepositNumber
                 .CrDr = TransactionNatureEnum.Debit
-                .TrnType = TransTypeEnum.CBSTransfer
+                .TrnType = TransactionTypeEnum.CBSTransfer
                 .TrnProcessType = TransProcessEnum.CBSPostings
                 .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                 .VoucherType = VoucherTypesEnum.TDClosing
@@ -131,7 +131,7 @@ Partial Public Class bDailyTransactions
                     .AcNo = mvarAcNo
                     .DepositNumber = Accounts.DepositMaster.DepositNumber
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TransTypeEnum.CBSTransfer
+                    .TrnType = TransactionTypeEnum.CBSTransfer
                     .TrnProcessType = TransProcessEnum.CBSPostings
                     .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                     .VoucherType = VoucherTypesEnum.TDClosing
@@ -202,7 +202,7 @@ Partial Public Class bDailyTransactions
                     .AcNo = mvarAcNo
                     .DepositNumber = Accounts.DepositMaster.DepositNumber
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TransTypeEnum.CBSTransfer
+                    .TrnType = TransactionTypeEnum.CBSTransfer
                     .TrnProcessType = TransProcessEnum.CBSPostings
                     .VoucherTakenFrom = ModuleTypesEnum.TermDepositModule
                     .VoucherType = VoucherTypesEnum.TDClosing

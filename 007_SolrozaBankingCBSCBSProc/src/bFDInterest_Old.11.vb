@@ -115,7 +115,7 @@ Partial Public Class bFDInterest_Old
                 If pCurAmt = Nothing Then GoTo ExitPostForCummPaidApplyForTDSCloseAc
 
                 With DbDaily
-                    .TrnType = TransactionTypesEnum.CBINT    'Modified on 12/11/2004 to change ihe IdicatorCode in FDIntScroll  
+                    .TrnType = TransactionTypeEnum.CBINT    'Modified on 12/11/2004 to change ihe IdicatorCode in FDIntScroll  
                     ' 1 posts to the interest paid GL, 2 to interest payable, and 3 to TDS
                     ' payable, with particulars naming the closed deposit.
                     If pGLPLAcNoFor = 1 Then
@@ -164,7 +164,7 @@ Partial Public Class bFDInterest_Old
                     .TrnProcessType = TransProcessEnum.AutoJV
                     ' This replaces the CBINT type set at the top of the block, so the row is
                     ' inserted as JVTFR.
-                    .TrnType = TransactionTypesEnum.JVTFR
+                    .TrnType = TransactionTypeEnum.JVTFR
 
                     ' A zero scroll id is treated as not set and is not passed to the record.
                     If vlngDailyScrollId <> 0 Then .ScrollID = vlngDailyScrollId

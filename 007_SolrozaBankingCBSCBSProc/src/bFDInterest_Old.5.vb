@@ -189,7 +189,7 @@ Partial Public Class bFDInterest_Old
                             .Particulars = " Reversal of Old Interest Provision for Branch " & pBrCode & " Scheme : " & CStr(objDeposit.Scheme)
                         End If
 
-                        .TrnType = TransactionTypesEnum.Provision
+                        .TrnType = TransactionTypeEnum.Provision
                         .AcNo = mGLAcNo
                         .DepositNumber = 0
                         .TrnDate = WorkingDate
@@ -240,7 +240,7 @@ Partial Public Class bFDInterest_Old
                                     .Particulars = " Reverse of Agg. Interest Provision for Branch " & pBrCode & " Scheme : " & CStr(objDeposit.Scheme) & "Old Prov. = " & vCurOldBrSchProvAmount & " New.Prov. " & vCurBrProvision
                                 End If
 
-                                .TrnType = TransactionTypesEnum.Provision
+                                .TrnType = TransactionTypeEnum.Provision
                                 .AcNo = mInterestPaidAcNo
                                 .DepositNumber = 0
                                 .TrnDate = WorkingDate
@@ -328,7 +328,7 @@ Partial Public Class bFDInterest_Old
                     .Particulars = " Interest Provision for " & mGLAcNo & "/" & CStr(objDeposit.DepositNumber) & " :" & objDeposit.ReceiptNumber
                 End If
 
-                .TrnType = TransactionTypesEnum.Provision
+                .TrnType = TransactionTypeEnum.Provision
                 .AcNo = mInterestPaidAcNo
                 ' Party-level entries carry the deposit number, while the aggregate postings in
                 ' this class use deposit number zero.
@@ -353,7 +353,7 @@ Partial Public Class bFDInterest_Old
                     If pReverseProv Then
                         .CrDr = TransactionNatureEnum.Debit
                         .Particulars = " Reverse for Interest Provision on Int. Apply in " & mGLAcNo & "/" & CStr(objDeposit.DepositNumber)
-                        .TrnType = TransactionTypesEnum.Provision
+                        .TrnType = TransactionTypeEnum.Provision
                         .AcNo = mInterestPayAcNo
                         .DepositNumber = objDeposit.DepositNumber
                         .TrnDate = WorkingDate
@@ -420,7 +420,7 @@ Partial Public Class bFDInterest_Old
             With objDailyTrn
 
                 .CrDr = TransactionNatureEnum.Credit
-                .TrnType = TransactionTypesEnum.Provision
+                .TrnType = TransactionTypeEnum.Provision
                 ' The receipt is a credit to the interest payable account at branch level, with
                 ' deposit number zero.
                 .AcNo = mInterestPayAcNo
@@ -543,7 +543,7 @@ Partial Public Class bFDInterest_Old
 
                 ' The record is saved with type Provision, which replaces the Transfer type set
                 ' above before the insert.
-                .TrnType = TransactionTypesEnum.Provision
+                .TrnType = TransactionTypeEnum.Provision
 
                 If vlngDailyScrollId Then .ScrollID = vlngDailyScrollId
                 ' Keeps the first non-zero batch number found on the transaction object in the
@@ -557,7 +557,7 @@ Partial Public Class bFDInterest_Old
                     ' first leg was saved.
                     If pIsFromApplyPrg Then
 
-                        .TrnType = TransactionTypesEnum.Provision
+                        .TrnType = TransactionTypeEnum.Provision
 
                         ''''interest payable or tds
                         .AcNo = mTDSPayableAcNo

@@ -85,11 +85,11 @@ Partial Public Class bFDInterest_Old
                 ' separate from the deposit GL.
                 If pIsTDSEntry = 1 And Me.gBaseType(pAcNo) <> AccountBaseEnum.Deposits Then
                     .DepositNumber = 0
-                    .TrnType = TransactionTypesEnum.Cash_Deposit
+                    .TrnType = TransactionTypeEnum.Cash_Deposit
                 ElseIf mIntPayableAc <> mDepositGLAc Then
-                    .TrnType = TransactionTypesEnum.OtherRecovery
+                    .TrnType = TransactionTypeEnum.OtherRecovery
                 Else
-                    .TrnType = TransactionTypesEnum.Cash_Deposit
+                    .TrnType = TransactionTypeEnum.Cash_Deposit
                 End If
                 .AcNo = pAcNo
                 .TrnDate = Me.WorkingDate
@@ -135,7 +135,7 @@ Partial Public Class bFDInterest_Old
                     If Not pIsTDSEntry = 1 Then
                         If vblnIsCalledFromDayBegin Then
                             If mIntPayableAc <> mDepositGLAc Then
-                                .TrnType = TransactionTypesEnum.Cash_Deposit
+                                .TrnType = TransactionTypeEnum.Cash_Deposit
                                 .AcNo = mIntPayableAc
                                 .ScrollID = vlngDailyScrollId
                                 .DepositNumber = 0
@@ -203,7 +203,7 @@ Partial Public Class bFDInterest_Old
                             With objDailyTran
                                 .CrDr = TransactionNatureEnum.Credit
                                 .AcNo = mDepositAc
-                                .TrnType = TransactionTypesEnum.Cash_Deposit
+                                .TrnType = TransactionTypeEnum.Cash_Deposit
                                 .TrnDate = Me.WorkingDate
                                 .Amount = eCurAmount
                                 .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
@@ -319,7 +319,7 @@ Partial Public Class bFDInterest_Old
                                         With objDailyTran
                                             .CrDr = TransactionNatureEnum.Debit
                                             .AcNo = mChargesReceivableAcno
-                                            .TrnType = TransactionTypesEnum.Cash_Deposit
+                                            .TrnType = TransactionTypeEnum.Cash_Deposit
                                             .TrnDate = Me.WorkingDate
                                             .Amount = Math.Abs(pCurAmt)
                                             .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
@@ -348,7 +348,7 @@ Partial Public Class bFDInterest_Old
                                         With objDailyTran
                                             .CrDr = TransactionNatureEnum.Credit
                                             .AcNo = eInterestRate(eArrLoop)
-                                            .TrnType = TransactionTypesEnum.Cash_Deposit
+                                            .TrnType = TransactionTypeEnum.Cash_Deposit
                                             .TrnDate = Me.WorkingDate
                                             .Amount = eCurAmount
                                             .VoucherType = VoucherTypesEnum.OTHERSVOUCHER
@@ -457,7 +457,7 @@ Partial Public Class bFDInterest_Old
                         ' vntArrlineItem holds the "account=percent / " list built as each credit
                         ' succeeds.
                         objDailyTran.Particulars = vntArrlineItem & "- Interest distributed into" & vntArrlineItem
-                        objDailyTran.TrnType = TransactionTypesEnum.OtherRecovery
+                        objDailyTran.TrnType = TransactionTypeEnum.OtherRecovery
                         objDailyTran.TrnProcessType = TransProcessEnum.Posting
                         If objDailyTran.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         End If

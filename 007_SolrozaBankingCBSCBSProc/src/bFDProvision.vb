@@ -801,7 +801,7 @@ Public Class bFDProvision
 
                 'IntPayable will be Debited 
                 .CrDr = TransactionNatureEnum.Provision
-                .TrnType = TransactionsTypeEnum.IntAppl
+                .TrnType = TransactionTypeEnum.IntAppl
                 .AcNo = BOXFDIntExpGLAcno
                 .TrnDate = WorkingDate
                 .Amount = pProvAmt
@@ -822,7 +822,7 @@ Public Class bFDProvision
                 'Crdr 3 is internal  complementry contra entry.
 
                 .CrDr = TransactionNatureEnum.Supplementary
-                .TrnType = TransactionsTypeEnum.IntAppl
+                .TrnType = TransactionTypeEnum.IntAppl
                 .AcNo = GLPerAcno
                 .TrnDate = WorkingDate
                 .Amount = pProvAmt
@@ -866,7 +866,7 @@ Public Class bFDProvision
             If pCurAmt > 0 Then
                 With oBankObj
                     .CrDr = If(pCurAmt > 0, TransactionNatureEnum.Supplementary, TransactionNatureEnum.Contra)
-                    .TrnType = TransactionsTypeEnum.IntAppl
+                    .TrnType = TransactionTypeEnum.IntAppl
                     .AcNo = pdblAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurAmt
@@ -886,7 +886,7 @@ Public Class bFDProvision
             If pCurTaxAmt > 0 Then
                 With oBankObj
                     .CrDr = TransactionNatureEnum.Contra
-                    .TrnType = TransactionsTypeEnum.DividendPaid
+                    .TrnType = TransactionTypeEnum.DividendPaid
                     .AcNo = pdblAcNo
                     .TrnDate = WorkingDate
                     .Amount = pCurTaxAmt
@@ -936,7 +936,7 @@ Public Class bFDProvision
 
                     'IntPayable will be Debited 
                     .CrDr = TransactionNatureEnum.Contra
-                    .TrnType = TransactionsTypeEnum.IntAppl
+                    .TrnType = TransactionTypeEnum.IntAppl
                     .AcNo = objAcType.InterestPaidAccount
                     .TrnDate = WorkingDate
                     .Amount = pCurPaidAmt

@@ -305,7 +305,7 @@ Partial Public Class bGuaranteeIssue
                     .AcNo = ReferenceAcNo
                     .BranchCode = BranchCode
                     .TrnDate = FetchWorkingDate(BranchCode)
-                    .TrnType = TransactionTypesEnum.Commission
+                    .TrnType = TransactionTypeEnum.Commission
                     .CrDr = TransactionNatureEnum.Credit
                     .Particulars = " Commission for Guarantee Extend"
                     .SystemGenerated = 1

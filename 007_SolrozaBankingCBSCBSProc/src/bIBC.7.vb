@@ -50,7 +50,7 @@ Partial Public Class bibc
             With objTransactions
                 .BranchCode = BranchCode
                 .TrnDate = pWorkingDate
-                .TrnType = TransactionsTypeEnum.BookTransfer
+                .TrnType = TransactionTypeEnum.BookTransfer
                 .RefNo = ibcnumber
                 .CrDr = 2
                 ' Particulars packs the bill number, branch and year, separated by "@". For
@@ -284,7 +284,7 @@ Partial Public Class bibc
                 .BranchCode = pBranchId
                 .CrDr = mCrDrType
                 .AcType = mAcType
-                .TrnType = TransactionsTypeEnum.BookTransfer
+                .TrnType = TransactionTypeEnum.BookTransfer
                 .Particulars = mParticulars
                 .EntryNode = mTerminalId
                 .Authorised = 1

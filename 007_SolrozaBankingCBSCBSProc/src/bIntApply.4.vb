@@ -62,7 +62,7 @@ Partial Public Class bIntApply
                         vnDTCrDr = 3
                         vsDTParticular = "Normal Cr. Int. " & RDView(i)("AcNo")
                         vnDTAcNo = RDView(i)("AcNo")
-                        vnDTTrnType = TransactionsTypeEnum.IntAppl
+                        vnDTTrnType = TransactionTypeEnum.IntAppl
                         vnDTBrCode = RDView(i)("BranchCode")
                         vnDTVchType = enuVoucherType.VchInterestCredit
                         sSaveDailyTrn()
@@ -141,7 +141,7 @@ Partial Public Class bIntApply
                         ' the particular.
                         vnDTAmount = Math.Abs(vnDTAmount)
                         vnDTAcNo = RDView(i)("AcNo")
-                        vnDTTrnType = TransactionsTypeEnum.IntAppl
+                        vnDTTrnType = TransactionTypeEnum.IntAppl
                         vnDTBrCode = RDView(i)("BranchCode")
                         vnDTVchType = enuVoucherType.VchInterestCredit
                         sSaveDailyTrn()
@@ -214,7 +214,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = 6
                     vsDTParticular = "Penal Dr. Int. "
                     vnDTAcNo = RDView(i)("AcNo")
-                    vnDTTrnType = TransactionsTypeEnum.IntAppl
+                    vnDTTrnType = TransactionTypeEnum.IntAppl
                     vnDTBrCode = RDView(i)("BranchCode")
                     vnDTVchType = VoucherTypesEnum.Penal_Interest
                     ' Term accounts use their own debit voucher type.
@@ -276,7 +276,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = 6
                     vsDTParticular = "Penal Dr. Int. "
                     vnDTAcNo = RDView(i)("AcNo")
-                    vnDTTrnType = TransactionsTypeEnum.IntAppl
+                    vnDTTrnType = TransactionTypeEnum.IntAppl
 
                     vnDTBrCode = RDView(i)("BranchCode")
                     vnDTVchType = VoucherTypesEnum.Penal_Interest
@@ -329,7 +329,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = 6
                     vsDTParticular = "Accumulated Int. "
                     vnDTAcNo = RDView(i)("AcNo")
-                    vnDTTrnType = TransactionsTypeEnum.IntAppl
+                    vnDTTrnType = TransactionTypeEnum.IntAppl
                     vnDTBrCode = RDView(i)("BranchCode")
                     vnDTVchType = enuVoucherType.VchInterestRealisation
                     sSaveDailyTrn()
@@ -393,7 +393,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = 6
                     vsDTParticular = "Accumulated Int. for A/c " & RDView(i)("AcNo")
                     vnDTAcNo = vnIntReceivable
-                    vnDTTrnType = TransactionsTypeEnum.IntAppl
+                    vnDTTrnType = TransactionTypeEnum.IntAppl
                     vnDTBrCode = RDView(i)("BranchCode")
                     vnDTVchType = enuVoucherType.VchInterestRealisation
                     sSaveDailyTrn()

@@ -46,7 +46,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = TransactionNatureEnum.Debit
                     vsDTParticular = "Tax On Dr. Int. "
                     vnDTAcNo = FilteredView.Item(lintIndex).Item("AcNo")
-                    vnDTTrnType = TransactionTypesEnum.Interest
+                    vnDTTrnType = TransactionTypeEnum.Interest
                     vnDTBrCode = FilteredView.Item(lintIndex).Item("BranchCode")
                     vnDTVchType = VoucherTypesEnum.PaymentVoucher
                     sSaveDailyTrn()
@@ -82,7 +82,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = TransactionNatureEnum.Debit
                     vsDTParticular = "Tax On Cr. Int. -TDS "
                     vnDTAcNo = FilteredView.Item(lintIndex).Item("AcNo")
-                    vnDTTrnType = TransactionTypesEnum.TDS
+                    vnDTTrnType = TransactionTypeEnum.TDS
                     vnDTBrCode = FilteredView.Item(lintIndex).Item("BranchCode")
                     vnDTVchType = VoucherTypesEnum.PaymentVoucher
 
@@ -226,21 +226,21 @@ Partial Public Class bIntApply
                         vnDTAcNo = varIntReceiveAccount
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Credit
-                        vnDTTrnType = TransactionTypesEnum.IntRec7Dep
+                        vnDTTrnType = TransactionTypeEnum.IntRec7Dep
                         sSaveDailyTrn()
                     End If
                     If varIntPayBranch > 0 And varIntPayGL > 0 And varAcTDly = 1 Then
                         vnDTAcNo = varIntPayBranch
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Debit
-                        vnDTTrnType = TransactionTypesEnum.TDS
+                        vnDTTrnType = TransactionTypeEnum.TDS
                         vsDTParticular = "Interest Ind 7 Payble Revers voucher"
                         sSaveDailyTrn()
 
                         vnDTAcNo = varIntPayGL
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Credit
-                        vnDTTrnType = TransactionTypesEnum.TDS
+                        vnDTTrnType = TransactionTypeEnum.TDS
                         vsDTParticular = "Interest Ind 7 Rece. Revers voucher"
                         sSaveDailyTrn()
                     End If
@@ -255,7 +255,7 @@ Partial Public Class bIntApply
                         vnDTAcNo = varPenalIntCrAcNo
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Credit
-                        vnDTTrnType = TransactionTypesEnum.IntRec7Dep
+                        vnDTTrnType = TransactionTypeEnum.IntRec7Dep
                         sSaveDailyTrn()
                     End If
                     ' The payable/receivable pair posts the same penal amount, so debits and
@@ -264,14 +264,14 @@ Partial Public Class bIntApply
                         vnDTAcNo = varIntPayBranch
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Debit
-                        vnDTTrnType = TransactionTypesEnum.TDS
+                        vnDTTrnType = TransactionTypeEnum.TDS
                         vsDTParticular = "Interest Ind 7 Payble Revers voucher"
                         sSaveDailyTrn()
 
                         vnDTAcNo = varIntPayGL
                         vnDTVchType = VoucherTypesEnum.PaymentVoucher
                         vnDTCrDr = TransactionNatureEnum.Credit
-                        vnDTTrnType = TransactionTypesEnum.TDS
+                        vnDTTrnType = TransactionTypeEnum.TDS
                         vsDTParticular = "Interest Ind 7 Rece. Revers voucher"
                         sSaveDailyTrn()
                     End If

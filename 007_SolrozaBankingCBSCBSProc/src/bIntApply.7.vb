@@ -121,7 +121,7 @@ Partial Public Class bIntApply
                         Case 6
                             blnPosted = True
                             vnDTCrDr = 3
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Debit_PayableAccount
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Debit_PayableAccount
                             vnDTAcNo = dblAccuredAcno
                             vnDTAmount = vnBrInd7Cr
                             vsDTParticular = "Provision for Ind7 Int Payable A/c"
@@ -140,7 +140,7 @@ Partial Public Class bIntApply
                         Case 8
                             blnPosted = True
                             vnDTCrDr = 3
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Trsf_From_Party_Ac
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Trsf_From_Party_Ac
                             vnDTAcNo = dblTDSDrAcno
                             vnDTAmount = vnBrTaxOnDrInt
                             vsDTParticular = "Trsf from Party Ac - "
@@ -149,7 +149,7 @@ Partial Public Class bIntApply
                         Case 10
                             blnPosted = True
                             vnDTCrDr = 3
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Debit_PayableAccount
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Debit_PayableAccount
                             vnDTAcNo = dblAccuredAcno
                             vnDTAmount = vnBrInd7Cr
                             vsDTParticular = "Trsf from Pay A/c - Cr. Acc.Int"
@@ -173,7 +173,7 @@ Partial Public Class bIntApply
                     ' below is always written.
                     If blnFromDayEnd Then
                         vnDTCrDr = 6
-                        vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                        vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                         vnDTAcNo = dblIndRecicAcno
                         vnDTAmount = decDrIntAmount
                         vnDTBrCode = txtFromBr
@@ -204,7 +204,7 @@ Partial Public Class bIntApply
                             ' Each receivable entry (CrDr 6) is followed by an entry of the same
                             ' amount with CrDr 3, so the pair balances.
                             vnDTCrDr = 6
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                             vnDTAcNo = dblIndRecicAcno
                             vnDTAmount = vnBrInd7
                             vsDTParticular = "Interest Ind 7 Receivable Entry"
@@ -222,7 +222,7 @@ Partial Public Class bIntApply
                             '12.03.2015 end
 
                             vnDTCrDr = 3
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                             vnDTAmount = vnBrInd7
                             vsDTParticular = "Interest Ind 7 Payble Entry"
                             If lNature = EnumClass.BankNatureEnum.Overdraft Then
@@ -238,7 +238,7 @@ Partial Public Class bIntApply
                         If dblIndRecicNPApayAcno > 0 And dblIndRecicNPAAcno > 0 And vnBrInd7NPA > 0 And bytGenerateInt7RecPayVch = 1 Then
 
                             vnDTCrDr = 6
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                             vnDTAcNo = dblIndRecicNPAAcno
 
                             vnDTAmount = vnBrInd7NPA
@@ -250,7 +250,7 @@ Partial Public Class bIntApply
 
                             vnDTAcNo = dblIndRecicNPApayAcno
                             vnDTCrDr = 3
-                            vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                            vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                             vnDTAmount = vnBrInd7NPA
                             vsDTParticular = "NPA Interest Ind 7 Payble Entry"
                             If lNature = EnumClass.BankNatureEnum.Overdraft Then
@@ -269,14 +269,14 @@ Partial Public Class bIntApply
                     If dbPenalIntAcno > 0 And dblPenalPayAcno > 0 And vnBrInd7Penal > 0 And bytGenerateInt7RecPayVch = 1 Then
 
                         vnDTCrDr = 6
-                        vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                        vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                         vnDTAcNo = dbPenalIntAcno
                         vnDTAmount = vnBrInd7Penal
                         vsDTParticular = "Extra Interest Receivable Entry"
                         sSaveDailyTrn()
 
                         vnDTCrDr = 3
-                        vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                        vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                         vnDTAcNo = dblPenalPayAcno
                         vnDTAmount = vnBrInd7Penal
                         vsDTParticular = "Extra Interest Payble Entry"
@@ -290,14 +290,14 @@ Partial Public Class bIntApply
                     End If
                     If dblAccuredAcno > 0 And dblIndRecicAcno > 0 And vnBrInd7Penal > 0 And bytGenerateInt7RecPayVch = 1 Then
                         vnDTCrDr = 6
-                        vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                        vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                         vnDTAcNo = dblIndRecicAcno
                         vnDTAmount = vnBrInd7Penal
                         vsDTParticular = "Penal Interest Ind 7 Receivable Entry"
                         sSaveDailyTrn()
 
                         vnDTCrDr = 3
-                        vnDTTrnType = EnumClass.DBTrnTypeEnum.Receipt_By_Cash
+                        vnDTTrnType = EnumClass.TransactionTypeEnum.Receipt_By_Cash
                         vnDTAcNo = dblAccuredAcno
                         vnDTAmount = vnBrInd7Penal
                         vsDTParticular = "Penal Interest Ind 7 Payble Entry"

@@ -152,7 +152,7 @@ Partial Public Class bIntApply
                                         ' Every line is an interest-type auto JV under the source
                                         ' account's branch.
                                         vnDTVchType = VoucherTypesEnum.Interest
-                                        vnDTTrnType = enuTransactionType.AutoJV
+                                        vnDTTrnType = TransactionTypeEnum.AutoJV
                                         vnDTBrCode = drAcMst("BranchCode")
                                         sSaveDailyTrn()
                                     Next vnSubItem

@@ -546,7 +546,7 @@ Public Class bInterBranchGLPLTransfer
                     .EntryNode = CShort(drRow!EntryNode)
 
                     .dlyTrnAmount = CDec(drRow!Amount)
-                    .dlyTrnType = Enums.EnumClass.TransTypeEnum.Transfer
+                    .dlyTrnType = Enums.EnumClass.TransactionTypeEnum.Transfer
                     .dlyCrDr = TransactionNatureEnum.Debit
                     ' A NULL DebitParti gives an empty string here, because DBNull.ToString
                     ' returns "".
@@ -586,7 +586,7 @@ Public Class bInterBranchGLPLTransfer
                     .EntryNode = CShort(drRow!EntryNode)
 
                     .dlyTrnAmount = CDec(drRow!Amount)
-                    .dlyTrnType = Enums.EnumClass.TransTypeEnum.Transfer
+                    .dlyTrnType = Enums.EnumClass.TransactionTypeEnum.Transfer
                     .dlyCrDr = TransactionNatureEnum.Credit
                     ' As on the debit side, a NULL CreditParti gives an empty string.
                     .dlyParticulars = drRow!CreditParti.ToString.Trim

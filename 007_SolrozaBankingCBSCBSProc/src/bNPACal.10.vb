@@ -52,7 +52,7 @@ Partial Public Class bNpaCal
                     If pIsRevVch = True Then
                         .CrDr = 6
                     End If
-                    .TrnType = EnumTransactionType.TransferCr
+                    .TrnType = TransactionTypeEnum.TransferCr
                     .Amount = pIntProvAmt
                     .AcType = gAccountType(NpaIntCrAc)
                     .VoucherType = VoucherTypesEnum.TransferVoucher
@@ -100,7 +100,7 @@ Partial Public Class bNpaCal
                     If pIsRevVch = True Then
                         .CrDr = 6
                     End If
-                    .TrnType = EnumTransactionType.TransferCr
+                    .TrnType = TransactionTypeEnum.TransferCr
                     .Amount = pPrinProvAmt
                     .AcType = gAccountType(NpaPrincipalCrAc)
                     If pIsRevVch = True Then
@@ -293,7 +293,7 @@ ExitProc:
                     .BranchCode = CInt(gBranchCode(pAcno))
                     .TrnDate = pWorkingDate
                     .AcType = gAccountType(pAcno)
-                    .TrnType = EnumTransactionType.Int7Effect
+                    .TrnType = TransactionTypeEnum.Int7Effect
                     .Amount = pIntInd7Amt
                     .Particulars = "Int7 Interest Party Effect"
                     .CrDr = TransactionNatureEnum.Debit
@@ -332,7 +332,7 @@ ExitProc:
                                 .AcNo = overdraftId
                                 .AcType = gAccountType(overdraftId)
                                 .CrDr = TransactionNatureEnum.Credit
-                                .TrnType = EnumTransactionType.Int7Effect
+                                .TrnType = TransactionTypeEnum.Int7Effect
                                 .Amount = pIntInd7Amt
                                 .TrnProcessType = TransProcessEnum.DayEndProcess
                                 .Particulars = "Application for Ind7 Int Receivable A/c Against Party A/c# " & pAcno
@@ -433,7 +433,7 @@ ExitProc:
                         ' A reversal swaps sides: the provision credit account is debited and the
                         ' debit account credited.
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
-                        .TrnType = EnumTransactionType.TransferCr
+                        .TrnType = TransactionTypeEnum.TransferCr
                         .Amount = mIntProvAmt
                         .AcType = gAccountType(NpaIntCrAc)
                         .VoucherType = VoucherTypesEnum.TransferVoucher
@@ -475,7 +475,7 @@ ExitProc:
                         .TrnDate = pWorkingDate
                         .CrDr = TransactionNatureEnum.Credit
                         If IsReversed = 1 Then .CrDr = TransactionNatureEnum.Debit
-                        .TrnType = EnumTransactionType.TransferCr
+                        .TrnType = TransactionTypeEnum.TransferCr
                         .Amount = mIntProvAmt
                         .AcType = gAccountType(NpaPrincipalCrAc)
                         If IsReversed = 1 Then

@@ -14,7 +14,7 @@ Partial Public Class bocc
         Try
             bAI = New bAmortiseIntChg
             With bAI
-                .TrnType = TrnTypes.AmortiseInterestWithChargeCutting
+                .TrnType = TransactionTypeEnum.AmortiseInterestWithChargeCutting
                 .CrDr = TransactionType.ContraCredit
                 .TrnDate = pWorkingDate
                 .RefAcNo = Acno
@@ -357,8 +357,8 @@ Partial Public Class bocc
                 End If
                 ' Customer leg first. The opposite leg below goes to the control type's
                 ' interest-receivable P&L account with the same amount and narration.
-                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lDrCr, lNarration, Acno, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
-                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lCrDr, lNarration, lToGlPlAc, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TrnTypes.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
+                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lDrCr, lNarration, Acno, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TransactionTypeEnum.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
+                fPostDiffVoucher = bOCC.PostDailyTrans(DueDtAuthoNode, lDiffAmount, lCrDr, lNarration, lToGlPlAc, Number, FetchWorkingDate(BranchCode), TrnTypeGroup.BillsType, TransactionTypeEnum.OCCDiffInterest, 1, PostingModule.OCC, 0, BranchCode, DueDtSupervisor, DueDtOperator, DataUpdateEnum.Insert, "", 0, FetchWorkingDate(BranchCode), True, False, False, True, True, "", 0, Nothing, 0, False)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "fPostDiffVoucher", g_modName)

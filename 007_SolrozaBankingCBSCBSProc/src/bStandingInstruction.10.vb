@@ -542,7 +542,7 @@ Partial Public Class bStandingInstruction
                                     ElseIf BaseTypeCredit = BaseTypeEnum.bstLockerSecurityAccount Then
                                         If bDailyTrans.Accounts.GetRecord(rowSI("CreditAcno"), 0, 0, 0, True, True) Then
                                             bDailyTrans.VoucherType = VoucherTypesEnum.CashVoucher
-                                            bDailyTrans.TrnType = TransactionTypesEnum.ttfLockerReceipt
+                                            bDailyTrans.TrnType = TransactionTypeEnum.ttfLockerReceipt
                                             bDailyTrans.Amount = netAmt
                                             bDailyTrans.AcNo = rowSI("CreditAcno")
                                             bDailyTrans.BranchCode = rowSI("BranchCode")

@@ -369,7 +369,7 @@ Partial Public Class bStandingInstruction
                             objDailyTransactions.EntryNode = NodeID
                             objDailyTransactions.OperatorID = UserId
                             objDailyTransactions.Supervisor = UserId
-                            objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                            objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
                             objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
 
                             objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
@@ -424,7 +424,7 @@ Partial Public Class bStandingInstruction
                                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                             objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("CreditParticulars")
                                             objDailyTransactions.CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
-                                            objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                                            objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
 
                                             ' For a deposit credit, VoucherType keeps the debit
                                             ' leg's value unless the scheme is "R", which sets
@@ -552,7 +552,7 @@ Partial Public Class bStandingInstruction
                                     ElseIf Crbase = EnumClass.BaseTypeEnum.Locker Then
                                         If objDailyTransactions.Accounts.GetRecord(CDbl(oRow("CreditAcno")), 0, 0, 0, True, True) Then
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENTTOLOCKER
-                                            objDailyTransactions.TrnType = EnumTransactionType.LockerTrn
+                                            objDailyTransactions.TrnType = TransactionTypeEnum.LockerTrn
                                             objDailyTransactions.Amount = sngSiAmount
                                             objDailyTransactions.AcNo = CDbl(oRow("CreditAcno"))
                                             objDailyTransactions.BranchCode = oRow("BranchCode")
@@ -738,7 +738,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.Amount = oRow("SIcharges")
                                         objDailyTransactions.AcNo = oRow("DebitAcno")
                                         objDailyTransactions.BranchCode = oRow("BranchCode")
-                                        objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                                        objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
                                         objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                         objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
@@ -777,7 +777,7 @@ Partial Public Class bStandingInstruction
                                         objDailyTransactions.AcNo = intBMAcntNo
                                         objDailyTransactions.BranchCode = oRow("BranchCode")
                                         objDailyTransactions.AcType = gAccountType(intBMAcntNo)
-                                        objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                                        objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
                                         objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                                         objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit
                                         objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Charges"
@@ -863,7 +863,7 @@ EndLoop:
                             objDailyTransactions.AcNo = oRow("DebitAcno")
                             objDailyTransactions.BranchCode = oRow("BranchCode")
                             objDailyTransactions.AcType = gAccountType(oRow("DebitAcno"))
-                            objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                            objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Debit
                             objDailyTransactions.Particulars = "SI No.: " & oRow("Code") & " SI Unexecution Charges"
@@ -874,7 +874,7 @@ EndLoop:
                             objDailyTransactions.Amount = oRow("UnExecutionChg")
                             objDailyTransactions.AcNo = intBMAcntNoExec
                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                            objDailyTransactions.TrnType = EnumTransactionType.Withdrawal
+                            objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
                             objDailyTransactions.AcType = gAccountType(intBMAcntNoExec)
                             objDailyTransactions.LedgerNumber = objDailyTransactions.Accounts.Ledger
                             objDailyTransactions.CrDr = EnumClass.TransactionNatureEnum.Credit

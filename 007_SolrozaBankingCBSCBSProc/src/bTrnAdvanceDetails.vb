@@ -492,7 +492,7 @@ Public Class bTrnAdvanceDetails
                     With objTrn
                         .AcType = gAccountType(objAcMAster.Acno)
                         .CrDr = bCrDr
-                        .TrnType = TrnTypesEnum.NewLoanLedgerfees
+                        .TrnType = TransactionTypeEnum.NewLoanLedgerfees
                         .AcNo = objAcMAster.Acno
                         .Particulars = Particulars
                         .Supervisor = mOperator

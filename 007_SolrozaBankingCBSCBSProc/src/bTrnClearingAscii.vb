@@ -452,7 +452,7 @@ Public Class bTrnClearingAscii
                 ' uses for booking. The check therefore tests the entry the way it will be posted.
                 .VoucherType = VoucherTypesEnum.BuyDrafts
                 .VoucherTakenFrom = ModuleTypesEnum.Clearing_Input
-                .TrnType = TransactionTypesEnum.TransferDebit
+                .TrnType = TransactionTypeEnum.TransferDebit
                 .CrDr = TransactionNatureEnum.Debit
                 .OperatorStr = Me.OperatorStr
                 .EntryNode = Me.EntryNode
@@ -515,7 +515,7 @@ Public Class bTrnClearingAscii
                             .ChequeDate = dr("ChequeDate").Value
                             .ChequeNumber = dr("ChequeNumber").Value
                             .Amount = dr("Amount").Value
-                            .TrnType = TransactionTypesEnum.TransferDebit
+                            .TrnType = TransactionTypeEnum.TransferDebit
                             .CrDr = TransactionNatureEnum.Debit
                             .VoucherType = VoucherTypesEnum.BuyDrafts
                             .VoucherTakenFrom = ModuleTypesEnum.Clearing_Input

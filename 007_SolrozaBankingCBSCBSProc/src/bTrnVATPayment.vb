@@ -469,7 +469,7 @@ Public Class bTrnVatPayment
                 .TrnDate = Me.PaymentDate
                 .ValueDate = Me.PaymentDate
                 If pIsPayByBCPO = True Then
-                    .TrnType = TransactionTypesEnum.GovtChallan
+                    .TrnType = TransactionTypeEnum.GovtChallan
                 Else
                     .TrnType = TransactionTypeEnum.Transfer
                 End If

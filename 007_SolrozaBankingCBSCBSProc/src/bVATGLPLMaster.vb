@@ -687,7 +687,7 @@ ExitProc:
                 ' every pass.
                 With DailyTrans
                     .CrDr = TransactionNatureEnum.Debit
-                    .TrnType = TransactionTypesEnum.VAT
+                    .TrnType = TransactionTypeEnum.VAT
                     .AcNo = r("GlPlAcNo")
                     .TrnDate = CDate(pApplyDate)
                     .Amount = r("DRVatAmount")

@@ -406,7 +406,7 @@ Public Class bcommemoStockReceived
                     .AcNo = dblDrAcNo
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                     .Amount = DrAmt
-                    .TrnType = Enums.EnumClass.VoucherTransactionTypesEnum.Transfer
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.Transfer
                     .OperatorID = lgOpr
                     ' The authoriser passed in is recorded as both operator and supervisor of the
                     ' voucher.
@@ -437,7 +437,7 @@ Public Class bcommemoStockReceived
                     .AcNo = dblCrAcNo
                     .CrDr = Enums.EnumClass.TransactionNatureEnum.Credit
                     .Amount = crAmt
-                    .TrnType = Enums.EnumClass.VoucherTransactionTypesEnum.Transfer
+                    .TrnType = Enums.EnumClass.TransactionTypeEnum.Transfer
                     .OperatorID = lgOpr
                     .Supervisor = lgOpr
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.TransferVoucher

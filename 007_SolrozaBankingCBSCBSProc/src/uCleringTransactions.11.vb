@@ -51,7 +51,7 @@ Partial Public Class uCleringTransactions
                 CrDr = TransactionNatureEnum.Credit
                 ClgType = intClgTp
                 Particulars = "O/w Clg Through File"
-                TrnType = TransactionType.OutwardClearing
+                TrnType = TransactionTypeEnum.OutwardClearing
                 VoucherType = VoucherTypesEnum.ContraVoucher
                 VoucherTakenFrom = ModuleTypesEnum.OutwardClearing
 
@@ -128,7 +128,7 @@ Partial Public Class uCleringTransactions
                 TrnDate = dtWorkingDate
                 ClgType = intClgTp
                 CrDr = TransactionNatureEnum.Credit
-                TrnType = TransactionType.OutwardClearing
+                TrnType = TransactionTypeEnum.OutwardClearing
                 Amount = objArray1(2)
                 ChequeDate = objArray1(1)
                 ChequeNumber = objArray1(3)

@@ -109,7 +109,7 @@ Partial Public Class uCleringTransactions
                 .PendingAmount = pPendingAmt
                 .OperatorID = pOpr
                 .Supervisor = pSpr
-                .TrnType = TrnTypeEnum.TransferOutClearing
+                .TrnType = TransactionTypeEnum.TransferOutClearing
                 .InsertUpdateRecord(1)
             End With
             obj = Nothing

@@ -392,7 +392,7 @@ Partial Public Class uCleringTransactions
                         .Amount = crTotalRtnClgAmt
                         .VoucherType = VoucherTypesEnum.DebitVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-                        .TrnType = TrnTypesEnum.CashPayment
+                        .TrnType = TransactionTypeEnum.CashPayment
                         .CrDr = 2
 
                         .Particulars = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0294")

@@ -180,7 +180,7 @@ Partial Public Class uDailyTransactions
             ochgDailyTr.ValueDate = DBNull.Value
             ' Every remittance type, including PO, MT and TT, is posted with TrnType
             ' PurchaseOfDemandDraft.
-            ochgDailyTr.TrnType = TransTypeEnum.PurchaseOfDemandDraft
+            ochgDailyTr.TrnType = TransactionTypeEnum.PurchaseOfDemandDraft
             ochgDailyTr.AcNo = dblChargeAc
             ' Amount is the voucher amount passed in. ActualCharge is the computed charge, and
             ' crTrnAmt is the base the charge was calculated on.
@@ -250,7 +250,7 @@ Partial Public Class uDailyTransactions
                 If (iCRDR = TransactionNatureEnum.Debit Or iCRDR = TransactionNatureEnum.Credit) And (iVchTp = 4 Or iVchTp = 20) Then
 
                     ochgDailyTr.AcNo = dblAcNo
-                    ochgDailyTr.TrnType = TransTypeEnum.TransferWithdraw
+                    ochgDailyTr.TrnType = TransactionTypeEnum.TransferWithdraw
                     ochgDailyTr.CrDr = TransactionNatureEnum.Credit
                     If ochgDailyTr.InsertUpdateRecord(DataUpdateEnum.i) = False Then
                         Return False

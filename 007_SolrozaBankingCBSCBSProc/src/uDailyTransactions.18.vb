@@ -212,7 +212,7 @@ Partial Public Class uDailyTransactions
             End If
 
             'Allow loan amort.schedule in FC account
-            If (GetBankNature() = BankNatureEnum.FC AndAlso (mvarTrnType = TransactionType.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionType.LoanRecoveryThroughTransfer)) Then
+            If (GetBankNature() = BankNatureEnum.FC AndAlso (mvarTrnType = TransactionTypeEnum.TransactionLoanScheduleChequeDeposit Or mvarTrnType = TransactionTypeEnum.LoanRecoveryThroughTransfer)) Then
 
                 flg = True
                 pReason = 0

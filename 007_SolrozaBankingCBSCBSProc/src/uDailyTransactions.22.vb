@@ -54,7 +54,7 @@ Partial Public Class uDailyTransactions
                     Me.CrDr = TransactionNatureEnum.Debit
                     Me.BranchCode = lgBranchCode
                     Me.TrnDate = vTrnDate
-                    Me.TrnType = TransactionTypesEnum.FundsTransfered
+                    Me.TrnType = TransactionTypeEnum.FundsTransfered
                     Me.Particulars = "Funds Transfered To A/c:" & dblCrAcno & " , Amount:" & decChargeAmount
 
                     Me.TrnProcessType = TransProcessEnum.ClearingTransaction
@@ -117,7 +117,7 @@ Partial Public Class uDailyTransactions
                     Me.AcNo = dblCrAcno
                     Me.Amount = decChgAmt
                     Me.CrDr = TransactionNatureEnum.Debit
-                    Me.TrnType = TransactionTypesEnum.Charges
+                    Me.TrnType = TransactionTypeEnum.Charges
                     Me.Particulars = "Funds Sweeping Charges"
                     Me.TrnProcessType = TransProcessEnum.ClearingTransaction
                     bRetValue = Me.InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -178,7 +178,7 @@ Partial Public Class uDailyTransactions
             LoanTrnDetObj = New bTrnLoanDetails
             objDisbSchedule = New bDisbursementSchedule
 
-            If TrnType = TransactionTypesEnum.LoanEITransfer Then
+            If TrnType = TransactionTypeEnum.LoanEITransfer Then
 
                 'Obtain The Scroll info from trn_spl table at record number DailyAuto.
                 If Me.MySplTrnObj.GetRecord(Auto_Renamed, TrnDate, BranchCode, Nothing) Then

@@ -145,7 +145,7 @@ Partial Public Class uDailyTransactions
                         Me.BranchCode = pBranchId
                         Me.Amount = pTrnAmount
                         Me.CrDr = EnumClass.TransactionNatureEnum.UnclearedBalanceCredit
-                        Me.TrnType = EnumClass.ClearVoucherTypeEnum.IWCL_CLgRtn
+                        Me.TrnType = EnumClass.TransactionTypeEnum.IWCL_CLgRtn
                         Me.TrnDate = pTrnDate
                         Me.ChequeDate = pCheqDate
                         Me.ChequeNumber = 0

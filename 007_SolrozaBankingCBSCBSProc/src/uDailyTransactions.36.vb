@@ -99,11 +99,11 @@ Partial Public Class uDailyTransactions
 
                     mvarAmount = pAmount
 
-                    mvarTrnType = TrnTypeEnum.Sundries
+                    mvarTrnType = TransactionTypeEnum.Sundries
                     If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                        mvarTrnType = TrnTypeEnum.InterBankCredit
+                        mvarTrnType = TransactionTypeEnum.InterBankCredit
                     Else
-                        mvarTrnType = TransactionTypesEnum.InterBranch
+                        mvarTrnType = TransactionTypeEnum.InterBranch
                     End If
 
                     '3.1 Generates Debit to Branch Ho Ac No = LNK Account.
@@ -197,17 +197,17 @@ Partial Public Class uDailyTransactions
                             ' Only Cash, Clearing and CardCTS keep the original transaction type
                             ' on the customer-account entry. Any other value, including 0, is
                             ' posted as Sundries.
-                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
+                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TransactionTypeEnum.CardCTS) Then
                                 mvarTrnType = pOrgTrnType
                             Else
-                                mvarTrnType = TrnTypeEnum.Sundries
+                                mvarTrnType = TransactionTypeEnum.Sundries
                             End If
 
                             ' This check runs after the type is chosen, so for a credit bank, NEFT
                             ' file and other-bank vouchers become InterBankCredit even when the
                             ' original type was Cash, Clearing or CardCTS.
                             If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                                mvarTrnType = TrnTypeEnum.InterBankCredit
+                                mvarTrnType = TransactionTypeEnum.InterBankCredit
                             End If
                             Me.mvarVoucherType = pOrgVchType
                             Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
@@ -290,11 +290,11 @@ Partial Public Class uDailyTransactions
 
                         '2.3 Assign Transaction Amount, Type, Particulars and Ref No for Transaction.
                         Me.mvarAmount = pAmount
-                        mvarTrnType = TrnTypeEnum.Sundries
+                        mvarTrnType = TransactionTypeEnum.Sundries
                         If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                            mvarTrnType = TrnTypeEnum.InterBankCredit
+                            mvarTrnType = TransactionTypeEnum.InterBankCredit
                         Else
-                            mvarTrnType = TransactionTypesEnum.InterBranch
+                            mvarTrnType = TransactionTypeEnum.InterBranch
                         End If
                         Me.mvarParticulars = "A/c No: " & pAcno & " " & pParticulars & " Trn Taken Br:" & pTrnHostBr & " Trn To Br:" & pAcHostBr
                         If GetBankNature() = BankNatureEnum.Imprest Then
@@ -376,13 +376,13 @@ Partial Public Class uDailyTransactions
                             Me.mvarDepositNumber = intDepNo
                             Me.mvarWorkingBalance = decWorkingBal
 
-                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TrnTypeEnum.CardCTS) Then
+                            If pOrgTrnType <> 0 And (pOrgTrnType = TransactionTypeEnum.CASH Or pOrgTrnType = TransactionTypeEnum.CLEARING Or pOrgTrnType = TransactionTypeEnum.CardCTS) Then
                                 mvarTrnType = pOrgTrnType
                             Else
-                                mvarTrnType = TrnTypeEnum.Sundries
+                                mvarTrnType = TransactionTypeEnum.Sundries
                             End If
                             If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                                mvarTrnType = TrnTypeEnum.InterBankCredit
+                                mvarTrnType = TransactionTypeEnum.InterBankCredit
                             End If
                             Me.mvarVoucherType = pOrgVchType
                             Me.mvarVoucherTakenFrom = pOrgVchTakenFrom
@@ -505,11 +505,11 @@ Partial Public Class uDailyTransactions
                                     ' not reset here.
                                     Me.mvarAcNo = outAcHOBrAcno1
 
-                                    Me.mvarTrnType = TrnTypeEnum.Sundries
+                                    Me.mvarTrnType = TransactionTypeEnum.Sundries
                                     If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                                        mvarTrnType = TrnTypeEnum.InterBankCredit
+                                        mvarTrnType = TransactionTypeEnum.InterBankCredit
                                     Else
-                                        Me.mvarTrnType = TransactionTypesEnum.InterBranch
+                                        Me.mvarTrnType = TransactionTypeEnum.InterBranch
                                     End If
 
                                     ' The two head-office entries at branch outAcTypeCode take
@@ -537,11 +537,11 @@ Partial Public Class uDailyTransactions
                                         '4.2.2.i Enter SCY amount, + Credit or Debit Account Code.
                                         Me.mvarAcNo = outAcACno1
                                         Me.mvarBranchCode = outAcTypeCode
-                                        Me.mvarTrnType = TrnTypeEnum.Sundries
+                                        Me.mvarTrnType = TransactionTypeEnum.Sundries
                                         If Me._BankNature = BankNatureEnum.CreditBank And (pOrgVchTakenFrom = ModuleTypesEnum.NEFT_Files Or pOrgVchTakenFrom = ModuleTypesEnum.Other_Banks) Then
-                                            mvarTrnType = TrnTypeEnum.InterBankCredit
+                                            mvarTrnType = TransactionTypeEnum.InterBankCredit
                                         Else
-                                            Me.mvarTrnType = TransactionTypesEnum.InterBranch
+                                            Me.mvarTrnType = TransactionTypeEnum.InterBranch
                                         End If
                                         If pintOrgCrDr > 3 Then
                                             Me.mvarCrDr = TransactionNatureEnum.Withdrawal

@@ -509,7 +509,7 @@ Partial Public Class uDailyTransactions
                 .OperatorID = Me.Operator_Renamed
                 .Particulars = "New Loan Subsidy Account Againts A/c No " & pOrgAcNo
                 .TrnDate = Me.TrnDate
-                .TrnType = EnumClass.VoucherTransactionTypeEnum.LoanCreationByTransferTrn
+                .TrnType = EnumClass.TransactionTypeEnum.LoanCreationByTransferTrn
                 .TrnProcessType = EnumClass.TransProcessEnum.ThroughVouchar
                 .InsertUpdateRecord()
 

@@ -287,7 +287,7 @@ Partial Public Class uDailyTransactions
                         ' The contra row drops the cheque number but keeps the cheque date.
                         mvarChequeNumber = 0
                         mvarCrDr = intCrDr
-                        mvarTrnType = TransactionTypesEnum.InterBranch
+                        mvarTrnType = TransactionTypeEnum.InterBranch
 
                         mvarVoucherType = VoucherTypesEnum.ContraVoucher
                         mvarVoucherTakenFrom = lngVchTaken
@@ -432,7 +432,7 @@ Partial Public Class uDailyTransactions
 
                 ' A FreeFurnSupervision transaction is saved, but none of the dependent
                 ' updates run.
-                If TrnType <> TransactionTypesEnum.FreeFurnSupervision Then
+                If TrnType <> TransactionTypeEnum.FreeFurnSupervision Then
                     blnReturn = True
 
                     ' Credit clearing receives the original account only for an inter-branch
@@ -835,7 +835,7 @@ Partial Public Class uDailyTransactions
                     ' A passbook entry is written for non-asset accounts with trn type below
                     ' FDIXO, on coin or self passing. The branch must allow it for this
                     ' account type and currency.
-                    If Not mvarBaseType = BaseTypeEnum.Assets And mvarTrnType < TransactionTypesEnum.FDIXO And (TrnProcessType = TransProcessEnum.CoinTran Or TrnProcessType = TransProcessEnum.SelfTransPassing) Then
+                    If Not mvarBaseType = BaseTypeEnum.Assets And mvarTrnType < TransactionTypeEnum.FDIXO And (TrnProcessType = TransProcessEnum.CoinTran Or TrnProcessType = TransProcessEnum.SelfTransPassing) Then
 
                         If IsPassbookPrintingAllow(mvarBranchCode, mvarAcType, mvarCurrencyCode) Then
 

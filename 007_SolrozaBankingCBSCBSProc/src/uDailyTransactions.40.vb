@@ -242,7 +242,7 @@ Partial Public Class uDailyTransactions
                 mvarTrnDate = pTrnDate
                 mvarAcNo = pAcno
                 mvarAmount = pAmount
-                mvarTrnType = EnumClass.TrxType.GL_AC_NO_CASH_TRN
+                mvarTrnType = EnumClass.TransactionTypeEnum.GL_AC_NO_CASH_TRN
                 mvarParticulars = pParticulars & GetBusinessMessage(BusinessResource.TransResource, "Trn0466")
                 mvarVoucherType = EnumClass.VoucherTypesEnum.TransferVoucher
                 mvarVoucherTakenFrom = pOrgVchTakenFrom
@@ -274,7 +274,7 @@ Partial Public Class uDailyTransactions
                 If InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert) Then
 
                     mvarAcNo = pPayableAcno
-                    mvarTrnType = EnumClass.TrxType.GL_AC_NO_CASH_TRN
+                    mvarTrnType = EnumClass.TransactionTypeEnum.GL_AC_NO_CASH_TRN
                     mvarVoucherType = EnumClass.VoucherTypesEnum.IncomeLeak
                     mvarCrDr = EnumClass.TransactionNatureEnum.Debit
                     ' The particulars accumulate. For pAcno 1001 the debit text is the credit

@@ -350,7 +350,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("DepositNumber") = 0
             NewRow.Item("Status") = 0
 
-            NewRow.Item("Type") = CInt(TrnTypeEnum.vDeposit)
+            NewRow.Item("Type") = CInt(TransactionTypeEnum.vDeposit)
             NewRow.Item("CrDr") = CInt(TransactionNatureEnum.Debit)
             NewRow.Item("Amount") = pAmount
             NewRow.Item("Particulars") = pDebitPart
@@ -419,7 +419,7 @@ Partial Public Class dDailytransactions
             NewRow.Item("DepositNumber") = 0
             NewRow.Item("Status") = 0
 
-            NewRow.Item("Type") = CInt(TrnTypeEnum.vDeposit)
+            NewRow.Item("Type") = CInt(TransactionTypeEnum.vDeposit)
             NewRow.Item("CrDr") = CInt(TransactionNatureEnum.Credit)
             NewRow.Item("Amount") = pAmount
             NewRow.Item("Particulars") = pCreditPart

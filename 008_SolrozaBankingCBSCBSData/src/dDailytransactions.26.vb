@@ -255,7 +255,7 @@ Partial Public Class dDailytransactions
                     .dlyAcno = lngAccountBranchHO ' Account - Branch HO Account
                     .dlySystemGenerated = 1
                     .dlyValueDate = .TrnDate
-                    .dlyTrnType = TransTypeEnum.Clearing
+                    .dlyTrnType = TransactionTypeEnum.CLEARING
                     ' The direction of the HO voucher depends only on whether the caller's CrDr is
                     ' below 4.
                     If lngCrDr < 4 Then
@@ -305,7 +305,7 @@ Partial Public Class dDailytransactions
                     .dlyVoucherType = lngVoucherType
                     .dlyVoucherTakenFrom = lngVoucherFrom
                     .dlyValueDate = dteValueDate
-                    .dlyTrnType = TransTypeEnum.Clearing
+                    .dlyTrnType = TransactionTypeEnum.CLEARING
                     .dlyFundsTrf = 0
                     ' The party voucher keeps the caller's side but is fixed to CrDr 3 or 6.
                     If lngCrDr < 4 Then
@@ -390,9 +390,9 @@ Partial Public Class dDailytransactions
                     .dlyCrDr = 3
                     .dlyTrnAmount = .dlyTrnAmount
                     If MobileTrnType = 3 Then
-                        .dlyTrnType = TransTypeEnum.Clearing
+                        .dlyTrnType = TransactionTypeEnum.CLEARING
                     Else
-                        .dlyTrnType = TransTypeEnum.Cash
+                        .dlyTrnType = TransactionTypeEnum.CASH
                     End If
                     .dlyTDBatchNo = iTDBatchNo
                     .dlyFundsTrf = 0

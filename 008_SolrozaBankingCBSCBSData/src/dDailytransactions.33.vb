@@ -315,7 +315,7 @@ skipHOAccounts:
                 End If
                 pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                 pobjDB.dlyValueDate = pobjDB.TrnDate
-                pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                 'Bug 9196
                 If lint16crdr < 4 Then
                     ' Codes below 4 and codes of 4 and up are handled as opposite sides
@@ -420,7 +420,7 @@ skipHOAccounts:
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
                 pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
-                pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                 pobjDB.dlyParticulars = lstrParticulars
                 pobjDB.dlyCrDr = lint16crdr
                 pobjDB.dlyChequeDate = pobjDB.TrnDate
@@ -453,7 +453,7 @@ skipHOAccounts:
                     pobjDB.dlyAcno = ldblCurrentBalance
                     pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyValueDate = pobjDB.TrnDate
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                     If lint16crdr < 4 Then
                         pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                     Else
@@ -483,7 +483,7 @@ skipHOAccounts:
                     pobjDB.dlyAcno = ldblAcnoHO
                     pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyValueDate = pobjDB.TrnDate
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                     pobjDB.dlyCrDr = lint16crdr
                     pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
@@ -577,7 +577,7 @@ skipcontra1:
                     End If
                     pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                     pobjDB.dlyValueDate = pobjDB.TrnDate
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                     If lint16crdr < 4 Then
                         'Bug 3224
                         pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
@@ -714,7 +714,7 @@ skipcontra1:
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
                     pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
-                    pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                    pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                     pobjDB.dlyParticulars = lstrParticulars
                     If lint16crdr < 4 Then
                         pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
@@ -745,7 +745,7 @@ skipcontra1:
                         pobjDB.dlyAcno = ldblCurrentBalance
                         pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyValueDate = pobjDB.TrnDate
-                        pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                        pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                         If lint16crdr < 4 Then
                             pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
@@ -774,7 +774,7 @@ skipcontra1:
                         pobjDB.dlyAcno = ldblAcnoHO
                         pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                         pobjDB.dlyValueDate = pobjDB.TrnDate
-                        pobjDB.dlyTrnType = EnumClass.TransactionTypesEnum.BranchTrans
+                        pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                         If lint16crdr < 4 Then
                             pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                             pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
