@@ -101,9 +101,6 @@ Public Class EnumClass
         CITA
         DemandDraft
         PayOrder
-    End Enum
-
-    Public Enum AccountNaturesEnum
         Asset
     End Enum
 
@@ -236,10 +233,6 @@ Public Class EnumClass
 
     Public Enum AccountTypeEnum
         TermLoan
-        ODAccount
-        byLoanNatureADPC
-        byLoanNatureTL0
-        PayOrderAc
         GLPL
         GLCash
         GL
@@ -1118,6 +1111,10 @@ Public Class EnumClass
         btExternalLoans
         enuLiabilityBase
         Guarantee
+        byLoanNatureTL0
+        byLoanNatureADPC
+        PayOrderAc
+        DepositsScheme
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -2600,22 +2597,6 @@ Public Class EnumClass
         enumAboveMonthlyIncome
     End Enum
 
-    Public Enum EnumReportId
-        OBC_REGISTER_BOOK_COLLECTION
-        OBC_REGISTER_BOOK_DESPATCH
-        OBC_REGISTER_BOOK_RECEIPT
-        OBC_REGISTER_BOOK_REALISE
-        OBC_BOOK_REGISTER
-        rptDcbStatment
-    End Enum
-
-    Public Enum enumReportName
-        BranchWiseDABandCashOnHand
-        DailyDepositPositionBMA
-        Rpt_RemDDDUpReg
-        Rpt_RemDDCanReg
-    End Enum
-
     Public Enum EnumSignatoriesProcess
         Completed
     End Enum
@@ -4006,20 +3987,6 @@ Public Class EnumClass
         LoanTenureRed
     End Enum
 
-    Public Enum ReportEnum
-        rptBalBook3
-        rptBalanceBook
-        rTrialBalanceNepalSummaryWithOpening
-        rTrialBalSummaryWithOpening
-        rTrialBalanceNepal
-        rTrialBal
-        rTrialBalanceNepalSummaryWithOutOpening
-        rTrialBalSummaryWithOutOpening
-        rTrialBalanceNepalWithOutOpening
-        rTrialBalWithOutOpening
-        UnClaimedDepositForRBI
-    End Enum
-
     Public Enum ReportId
         rptBusinessGuarantorLmtRpt
         LimitRegister
@@ -4079,6 +4046,85 @@ Public Class EnumClass
         RPTMNGNDTRAN
         iCBS_MngDayEnd4GrandTotal
         rptBranchWiseSplDep
+        OBC_REGISTER_BOOK_COLLECTION
+        OBC_REGISTER_BOOK_DESPATCH
+        OBC_REGISTER_BOOK_RECEIPT
+        OBC_REGISTER_BOOK_REALISE
+        OBC_BOOK_REGISTER
+        rptDcbStatment
+        RepCashDeno_With
+        RepCashDenoVault
+        RepCashDeno_Without
+        RepCashDeno_Without_Vault
+        Cash_PaidSummary
+        Cash_Paid
+        Cash_PaidVault
+        rptBlank
+        CustomerLiabilityRegister
+        CustomerTotLiabilitySec
+        CustomerTotLiabilityAll
+        BranchWiseDABandCashOnHand
+        DailyDepositPositionBMA
+        Rpt_RemDDDUpReg
+        Rpt_RemDDCanReg
+        BorrAcLedgerSt
+        EVBEFENDailyPos
+        EVBEFENBorLoanRepaymentSche
+        BorrLoanRepayScheDetail
+        EVBEFENLoanRepaymentSche
+        LoanRepaymentSCheduleEVBEFENDetail
+        Trial_Balance_With_PL
+        TrialBalanceIndex_Landscape
+        Trial_Balance_Landscape
+        Trial_Balance
+        Trial_Balance_Indexed
+        Supplementary
+        SurityForLoanReport
+        AdvanceInspectionSecDueList
+        SecurityDueRegister
+        INTERESTACCCRUEDREPORT
+        InsurancePremiumDetailReport
+        InsurancePremiumSummaryReport
+        InterBankBorrowingReport
+        RatioAnalysisReport
+        UserLevelRegister
+        BranchStatus
+        MobileBakingAlert
+        SecurityWiseReport
+        SecurityWiseReportSumm
+        DemandCollection
+        DemandCollection2
+        DCRRegister
+        DCRRegister2
+        DCRRegister3
+        DCRRegister4
+        rptBalBook3
+        rptBalanceBook
+        rTrialBalanceNepalSummaryWithOpening
+        rTrialBalSummaryWithOpening
+        rTrialBalanceNepal
+        rTrialBal
+        rTrialBalanceNepalSummaryWithOutOpening
+        rTrialBalSummaryWithOutOpening
+        rTrialBalanceNepalWithOutOpening
+        rTrialBalWithOutOpening
+        UnClaimedDepositForRBI
+        Rep_CreditAdvice
+        Rep_SlipBookingData
+        Rep_MofGlobalchqReport
+        CashierwiseSummaryScroll
+        REJECTION_REASON_REPORT
+        RETIRE_EMPLOYEE_AC_LIST
+        NewAccountOpeningHD
+        Customer_Document
+        SeniorCitizen_Reg
+        ForwardBooking_Reg
+        OffLine_Limit_Entry
+        Clearing_Banks
+        Clearing_Branches
+        HO_Clearing_Banks
+        HoExtract
+        RptALMFdPeriodAmt = 10024
     End Enum
 
     Public Enum ReportOption
@@ -4420,7 +4466,6 @@ Public Class EnumClass
 
     Public Enum Status
         Initiated
-        Authorised
         Adjusted
         DeleteUpdate
         Unadjusted
@@ -6090,13 +6135,6 @@ Public Class EnumClass
         no = 0
     End Enum
 
-    Public Enum ReportNames
-        rptBlank
-        CustomerLiabilityRegister
-        CustomerTotLiabilitySec
-        CustomerTotLiabilityAll
-    End Enum
-
     Public Enum TRAN
         GuaranteeSanctionVerifyReject
     End Enum
@@ -6262,10 +6300,6 @@ Public Class EnumClass
         OtherBranch
         OtherInstitute
         AgentBranch
-    End Enum
-
-    Public Enum eAccountType
-        DepositsScheme
     End Enum
 
     Public Enum eDepositOption
@@ -6605,14 +6639,6 @@ Public Class EnumClass
         KGBSCSTFarmersReport
     End Enum
 
-    Public Enum ENReportList
-        INTERESTACCCRUEDREPORT
-        InsurancePremiumDetailReport
-        InsurancePremiumSummaryReport
-        InterBankBorrowingReport
-        RatioAnalysisReport
-    End Enum
-
     Public Enum ERP
         DailyDepositCheckList
         DailyDepositGrScrolls
@@ -6625,11 +6651,6 @@ Public Class EnumClass
         BalanceConfirmation
     End Enum
 
-    Public Enum EnumReportList
-        AdvanceInspectionSecDueList
-        SecurityDueRegister
-    End Enum
-
     Public Enum RemitRegister
         ALL_Register
     End Enum
@@ -6637,12 +6658,6 @@ Public Class EnumClass
     Public Enum RemitTrntype
         DD_CANCEL
         DD_REVALIDATE
-    End Enum
-
-    Public Enum Report
-        UserLevelRegister
-        BranchStatus
-        MobileBakingAlert
     End Enum
 
     Public Enum ReportCode
@@ -6653,26 +6668,6 @@ Public Class EnumClass
         GetClgBankwiseTotalData
         GetClgBankwiseListingData
         GetControllingBranchData
-    End Enum
-
-    Public Enum ReportList
-        Trial_Balance_With_PL
-        TrialBalanceIndex_Landscape
-        Trial_Balance_Landscape
-        Trial_Balance
-        Trial_Balance_Indexed
-        Supplementary
-        SurityForLoanReport
-    End Enum
-
-    Public Enum ReportName
-        RepCashDeno_With
-        RepCashDenoVault
-        RepCashDeno_Without
-        RepCashDeno_Without_Vault
-        Cash_PaidSummary
-        Cash_Paid
-        Cash_PaidVault
     End Enum
 
     Public Enum ReportNos
@@ -6690,17 +6685,6 @@ Public Class EnumClass
         ECSBranchWise
         ECSMonthlyNBranchwise
         ECSRejectionSummary
-    End Enum
-
-    Public Enum Reports
-        SecurityWiseReport
-        SecurityWiseReportSumm
-        DemandCollection
-        DemandCollection2
-        DCRRegister
-        DCRRegister2
-        DCRRegister3
-        DCRRegister4
     End Enum
 
     Public Enum ReportsIC
@@ -6744,15 +6728,6 @@ Public Class EnumClass
         BranchWiseClearingView
     End Enum
 
-    Public Enum eReportNames
-        BorrAcLedgerSt
-        EVBEFENDailyPos
-        EVBEFENBorLoanRepaymentSche
-        BorrLoanRepayScheDetail
-        EVBEFENLoanRepaymentSche
-        LoanRepaymentSCheduleEVBEFENDetail
-    End Enum
-
     Public Enum enumRptName
         RptFLDSIQPat
         RptITRatePat
@@ -6784,25 +6759,6 @@ Public Class EnumClass
         RD_PERIODWISEDEPOSIT
         RD_DCBCOMPONENTWISE
         RW_PRODUCT
-    End Enum
-
-    Public Enum enumReports
-        Rep_CreditAdvice
-        Rep_SlipBookingData
-        Rep_MofGlobalchqReport
-        CashierwiseSummaryScroll
-        REJECTION_REASON_REPORT
-        RETIRE_EMPLOYEE_AC_LIST
-        NewAccountOpeningHD
-        Customer_Document
-        SeniorCitizen_Reg
-        ForwardBooking_Reg
-        OffLine_Limit_Entry
-        Clearing_Banks
-        Clearing_Branches
-        HO_Clearing_Banks
-        HoExtract
-        RptALMFdPeriodAmt = 10024
     End Enum
 
     Public Enum DataTransferFromClass

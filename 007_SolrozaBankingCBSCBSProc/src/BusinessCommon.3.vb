@@ -344,7 +344,7 @@ Partial Public Class BusinessCommon
                 End With
 
 
-            ElseIf bytBaseType = EnumClass.AccountTypeEnum.ODAccount Then
+            ElseIf bytBaseType = EnumClass.BaseTypeEnum.eODAccount Then
 
 
                 objCCODIntCal = New bCCODIntCal

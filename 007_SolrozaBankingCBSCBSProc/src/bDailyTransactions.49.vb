@@ -82,9 +82,9 @@ Partial Public Class bDailyTransactions
             ' For DR and DRCoop banks, or when BankShortName is MIDETIA, ADPC loan accounts go on
             ' to the checks even for credits. That is the only way the credit-balance rule for
             ' ADPC below can be reached.
-            If (_BankNature = BankNatureEnum.DR Or _BankNature = BankNatureEnum.DRCoop OrElse (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA") And myAccount.BaseType = AccountTypeEnum.byLoanNatureADPC Then
+            If (_BankNature = BankNatureEnum.DR Or _BankNature = BankNatureEnum.DRCoop OrElse (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDETIA") And myAccount.BaseType = BaseTypeEnum.byLoanNatureADPC Then
 
-            ElseIf mvarCrDr < TransactionNatureEnum.CashDebit Or myAccount.BaseType < AccountTypeEnum.byLoanNatureTL0 Or myAccount.BaseType > AccountTypeEnum.byLoanNatureADPC Then
+            ElseIf mvarCrDr < TransactionNatureEnum.CashDebit Or myAccount.BaseType < BaseTypeEnum.byLoanNatureTL0 Or myAccount.BaseType > BaseTypeEnum.byLoanNatureADPC Then
                 IsValidForBalanceShortCharges = True
                 Exit Function
             End If
@@ -127,7 +127,7 @@ Partial Public Class bDailyTransactions
                 ' A credit to an ADPC loan with default passing may not leave the loan in credit.
                 ' Example: ClearBalance -1000 and a recovery of 1200 give +200, which fails. With
                 ' no recovery principle set, the whole amount counts.
-                If myAccount.BaseType = AccountTypeEnum.byLoanNatureADPC And (CrDr = TransactionNatureEnum.CashCredit Or CrDr = TransactionNatureEnum.ClearingCredit Or CrDr = TransactionNatureEnum.TransferCredit) Then
+                If myAccount.BaseType = BaseTypeEnum.byLoanNatureADPC And (CrDr = TransactionNatureEnum.CashCredit Or CrDr = TransactionNatureEnum.ClearingCredit Or CrDr = TransactionNatureEnum.TransferCredit) Then
                     If AcStd = StandardCodesEnum.DefaultPassingEnum Then  'Default Passing Indicator For OD Loan 
                         LoanRecAmt = Me.LoanRecPrinciple
                         If LoanRecAmt = 0 Then LoanRecAmt = tmpAmt

@@ -130,7 +130,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 End If
                             End If
                             ' A pay order account overrides the HO voucher type set above.
-                            If .Accounts.BaseType = AccountTypeEnum.PayOrderAc Then .VoucherType = VoucherTypesEnum.PayOrder
+                            If .Accounts.BaseType = BaseTypeEnum.PayOrderAc Then .VoucherType = VoucherTypesEnum.PayOrder
                             If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
 
                             End If

@@ -400,7 +400,7 @@ Partial Public Class bFDInterest
                                 .RemitDetails.AuthoriseSign2 = Operator_Renamed
                                 .RemitDetails.Commission = 0
                             End If
-                            If CustA_Nature = AccountTypeEnum.PayOrderAc Then
+                            If CustA_Nature = BaseTypeEnum.PayOrderAc Then
                                 vIsRemitRtnNode = True
                                 .VoucherType = VoucherTypesEnum.PCWith2BrS
                             End If

@@ -216,7 +216,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                             ' Loans and advances accounts whose GL is a liability get a bankers'
                             ' cheque; those whose GL is an asset get a demand draft with the
                             ' constituent bank code of that GL.
-                            If .Accounts.BaseType = BaseTypeEnum.LoansAndAdvances AndAlso (.Accounts.GLPL.AccountNature = AccountNatureEnum.Liability Or .Accounts.GLPL.AccountNature = AccountNaturesEnum.Asset) Then
+                            If .Accounts.BaseType = BaseTypeEnum.LoansAndAdvances AndAlso (.Accounts.GLPL.AccountNature = AccountNatureEnum.Liability Or .Accounts.GLPL.AccountNature = AccountNatureEnum.Asset) Then
                                 If .RemitDetails Is Nothing Then .RemitDetails = New bTrnRemitDetails
                                 If .Accounts.GLPL.AccountNature = AccountNatureEnum.Liability Then
                                     .VoucherType = VoucherTypesEnum.BankersCheque

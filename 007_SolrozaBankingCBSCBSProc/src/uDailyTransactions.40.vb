@@ -252,7 +252,7 @@ Partial Public Class uDailyTransactions
                 mvarSystemGenerated = 1
                 ' Status is always Authorised. Only the authorisation flag and the process type
                 ' depend on pIsAuthorised.
-                mvarStatus = EnumClass.Status.Authorised
+                mvarStatus = EnumClass.StatusEnum.Authorised
                 mvarAuthorised = EnumClass.AuthorisedEnum.UnAuthorised
                 TrnProcessType = EnumClass.TransProcessEnum.TransactionUnderEntry
 

@@ -216,19 +216,19 @@ Partial Public Class ClsReport1
             ' returned and blndata is left unchanged.
             Select Case mObcRegister
                 Case 1, 6, 12
-                    If Not cReport.GetReport(EnumReportId.OBC_REGISTER_BOOK_COLLECTION, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
+                    If Not cReport.GetReport(ReportId.OBC_REGISTER_BOOK_COLLECTION, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
 
                 Case 2, 7, 11
-                    If Not cReport.GetReport(EnumReportId.OBC_REGISTER_BOOK_DESPATCH, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
+                    If Not cReport.GetReport(ReportId.OBC_REGISTER_BOOK_DESPATCH, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
 
                 Case 3, 8
-                    If Not cReport.GetReport(EnumReportId.OBC_REGISTER_BOOK_RECEIPT, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
+                    If Not cReport.GetReport(ReportId.OBC_REGISTER_BOOK_RECEIPT, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
 
                 Case 4, 9
-                    If Not cReport.GetReport(EnumReportId.OBC_REGISTER_BOOK_REALISE, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
+                    If Not cReport.GetReport(ReportId.OBC_REGISTER_BOOK_REALISE, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
 
                 Case 5, 10
-                    If Not cReport.GetReport(EnumReportId.OBC_BOOK_REGISTER, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
+                    If Not cReport.GetReport(ReportId.OBC_BOOK_REGISTER, RptFileTypeEnum.CrystalReport, True) Then Return Nothing
             End Select
 
             ' The layout is fetched before this check. An empty result still returns Nothing, but

@@ -299,7 +299,7 @@ Partial Public Class ClsReport1
                 dtTempCR = OpenDataTable(strSQLSubRep, "", True)
 
                 Dim rptCashDenoWith As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                If crport.GetReport(ReportName.RepCashDeno_With, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                If crport.GetReport(ReportId.RepCashDeno_With, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                     rptCashDenoWith = (crport.m_Report)
                     rptCashDenoWith.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
                     ' If the report file has no subreport by this name, the error is ignored and
@@ -380,7 +380,7 @@ Partial Public Class ClsReport1
                 End If
 
                 Dim rptCashDenoWith As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                If crport.GetReport(ReportName.RepCashDenoVault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                If crport.GetReport(ReportId.RepCashDenoVault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                     rptCashDenoWith = (crport.m_Report)
                     rptCashDenoWith.Database.Tables().Item(0).SetDataSource(CType(dtGrand, System.Data.DataTable))
 
@@ -474,7 +474,7 @@ Partial Public Class ClsReport1
                 ' An empty result clears blndata. A failed GetReport returns Nothing and leaves it
                 ' as it was.
                 If dtTemp.Rows.Count > 0 Then
-                    If crport.GetReport(ReportName.RepCashDeno_Without, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                    If crport.GetReport(ReportId.RepCashDeno_Without, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                         rptCashDeno_Without = (crport.m_Report)
                         rptCashDeno_Without.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
 
@@ -518,7 +518,7 @@ Partial Public Class ClsReport1
                 End If
 
                 Dim rptCashDeno_Without As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                If crport.GetReport(ReportName.RepCashDeno_Without_Vault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                If crport.GetReport(ReportId.RepCashDeno_Without_Vault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                     rptCashDeno_Without = (crport.m_Report)
                     rptCashDeno_Without.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
                     Try
@@ -733,7 +733,7 @@ Partial Public Class ClsReport1
                     dtTempCR.AcceptChanges()
 
                     Dim rptCashPaid As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                    If crport.GetReport(ReportName.Cash_PaidSummary, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                    If crport.GetReport(ReportId.Cash_PaidSummary, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                         rptCashPaid = (crport.m_Report)
                         rptCashPaid.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
                         ' This subreport binding sits outside any Try. If the report file has no
@@ -1109,7 +1109,7 @@ Partial Public Class ClsReport1
                     End If
 
                     Dim rptCashPaid As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                    If crport.GetReport(ReportName.Cash_Paid, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                    If crport.GetReport(ReportId.Cash_Paid, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                         rptCashPaid = (crport.m_Report)
                         rptCashPaid.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
 
@@ -1189,7 +1189,7 @@ Partial Public Class ClsReport1
                     Return Nothing
                 End If
                 Dim rptCashPaid As CrystalDecisions.CrystalReports.Engine.ReportDocument
-                If crport.GetReport(ReportName.Cash_PaidVault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
+                If crport.GetReport(ReportId.Cash_PaidVault, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = True Then
                     rptCashPaid = (crport.m_Report)
                     rptCashPaid.Database.Tables().Item(0).SetDataSource(CType(dtTemp, System.Data.DataTable))
                     Try

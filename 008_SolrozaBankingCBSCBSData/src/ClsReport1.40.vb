@@ -27,7 +27,7 @@ Partial Public Class ClsReport1
 
             ' Users outside head office see only their own branch's accounts.
             If mBranchCode <> HOBRANCHCODE Then strCondition = strCondition & "  and b.branchcode = " & mBranchCode 'forbranch level
-            If rptObj.GetReport(EnumReportId.rptDcbStatment, EnumClass.RptFileTypeEnum.PDF, True) = False Then
+            If rptObj.GetReport(ReportId.rptDcbStatment, EnumClass.RptFileTypeEnum.PDF, True) = False Then
                 Return Nothing
             End If
 

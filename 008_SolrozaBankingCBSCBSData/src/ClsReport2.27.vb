@@ -81,7 +81,7 @@ Partial Public Class ClsReport2
             End If
             ' GetReport loads the layout into objCall.m_Report. When it fails, the function
             ' returns Nothing and leaves blnData unchanged.
-            If objCall.GetReport(enumReports.NewAccountOpeningHD, RptFileTypeEnum.MainReport, True) = True Then
+            If objCall.GetReport(ReportId.NewAccountOpeningHD, RptFileTypeEnum.MainReport, True) = True Then
                 ' The region date is added to the title only when the caller asks for it and the
                 ' layout's report type is not 2.
                 If showsecondDate = True And objCall.mByteReportType <> 2 Then

@@ -74,9 +74,9 @@ Partial Public Class ClsReport2
             objrep = New clsCallReport
 
             If OnlyBalance Then
-                lngRepId = ReportEnum.rptBalBook3
+                lngRepId = ReportId.rptBalBook3
             Else
-                lngRepId = ReportEnum.rptBalanceBook
+                lngRepId = ReportId.rptBalanceBook
             End If
             ' For a direct report the caller's mReport and mByteReportType are used unchanged and
             ' must already be set. Otherwise both are replaced by the loaded template.

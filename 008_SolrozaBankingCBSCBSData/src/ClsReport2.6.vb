@@ -99,7 +99,7 @@ Partial Public Class ClsReport2
                 End If
 
 
-                If (creportobject.GetReport((EnumReportName.Rpt_RemDDCanReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
+                If (creportobject.GetReport((ReportId.Rpt_RemDDCanReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
 
                     If mopttype = 1 Then
 
@@ -300,7 +300,7 @@ BLNNODATA:
                 End If
 
 
-                If (creportobject.GetReport((EnumReportName.Rpt_RemDDDUpReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
+                If (creportobject.GetReport((ReportId.Rpt_RemDDDUpReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
 
                     If mopttype = 1 Then
 

@@ -116,12 +116,12 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
 
             ' With P&L chosen, the landscape and indexed options are ignored.
             If pWithPL Then
-                ReportNo = ReportList.Trial_Balance_With_PL
+                ReportNo = ReportId.Trial_Balance_With_PL
             Else
                 If blnLandscape Then
-                    If pIndexed Then ReportNo = ReportList.TrialBalanceIndex_Landscape Else ReportNo = ReportList.Trial_Balance_Landscape
+                    If pIndexed Then ReportNo = ReportId.TrialBalanceIndex_Landscape Else ReportNo = ReportId.Trial_Balance_Landscape
                 Else
-                    If Not pIndexed Then ReportNo = ReportList.Trial_Balance Else ReportNo = ReportList.Trial_Balance_Indexed
+                    If Not pIndexed Then ReportNo = ReportId.Trial_Balance Else ReportNo = ReportId.Trial_Balance_Indexed
                 End If
             End If
 
@@ -131,7 +131,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
             If pIsDirectReport Then
                 blnGetReport = True
             Else
-                If ReportNo = ReportList.Trial_Balance_Landscape Then
+                If ReportNo = ReportId.Trial_Balance_Landscape Then
                     ' Only the plain landscape trial balance is loaded with False as the third
                     ' argument.
                     blnGetReport = RepObject.GetReport(ReportNo, RptFileTypeEnum.STIMULSOFT, False)
@@ -282,7 +282,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
 
                 ' The reverse-liability subreport and its labels exist only in the plain landscape
                 ' trial balance.
-                If ReportNo = ReportList.Trial_Balance_Landscape Then
+                If ReportNo = ReportId.Trial_Balance_Landscape Then
                     With mReport
                         Try
 
@@ -401,7 +401,7 @@ Partial Public Class ClsReportBr1 : Inherits clsCommon
             If pIsDirectReport Then
                 blnGetReport = True
             Else
-                blnGetReport = RepObject.GetReport(ReportList.Supplementary, _
+                blnGetReport = RepObject.GetReport(ReportId.Supplementary, _
                                 RptFileTypeEnum.STIMULSOFT, True)
                 mReport = RepObject.m_Report
                 mByteReportType = RepObject.mByteReportType

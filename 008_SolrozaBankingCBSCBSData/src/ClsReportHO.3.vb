@@ -40,7 +40,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Customer Document Report
-            If repClass.GetReport(enumReports.Customer_Document, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.Customer_Document, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 If chkAllType = False Then
                     ' If any named object is missing from the report file, the exception is
                     ' swallowed and the remaining lines in this block are skipped. The show block
@@ -167,7 +167,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Senior Citizen Register
-            If repClass.GetReport(enumReports.SeniorCitizen_Reg, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.SeniorCitizen_Reg, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                     ' The acname subquery must find at most one account type per code and
                     ' currency, or the query fails.
@@ -234,7 +234,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Forward Booking Register
-            If repClass.GetReport(enumReports.ForwardBooking_Reg, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.ForwardBooking_Reg, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 ' Rows with status 1 are excluded. The bank, the branch and the filter must all
                 ' share one city, so a bank with no branch in mCityCode does not appear.
                 strQuery = " select f.acno ,a.name,f.trndate,f.chequedate ,f.amount,f.forwardbookdate ,f.chequenumber ,f.bankcode ,bk.name as bankname , " & _
@@ -289,7 +289,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Off Line Limit Entry Report
-            If repClass.GetReport(enumReports.OffLine_Limit_Entry, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.OffLine_Limit_Entry, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 ' Plain joins mean an account missing from accountmaster or accounts is dropped.
                 ' No branch or date filter is applied, so every matching limit is listed.
                 strQuery = " select o.acno , o.branchlimit  , am.clearbalance , a.name , a.actype  from OffLineLimits o , accountmaster am , accounts a  where o.acno = am.acno and o.acno = a.acno "
@@ -340,7 +340,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Clearing Banks Report
-            If repClass.GetReport(enumReports.Clearing_Banks, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.Clearing_Banks, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 ' A city code of 0 is the default and means all cities.
                 If mCityCode <> 0 Then
                     strQuery1 = " and clg.citycode = " & mCityCode
@@ -390,7 +390,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for Clearing Branches Report
-            If repClass.GetReport(enumReports.Clearing_Branches, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.Clearing_Branches, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 If mCityCode <> 0 Then
                     strQuery1 = " and clg.citycode = " & mCityCode
                 End If
@@ -438,7 +438,7 @@ Partial Public Class ClsReportHO
         Dim repClass As New clsCallReport
         Try
             'Get Report Object for HO Clearing Banks Report
-            If repClass.GetReport(enumReports.HO_Clearing_Banks, EnumClass.RptFileTypeEnum.RPT, True) = True Then
+            If repClass.GetReport(ReportId.HO_Clearing_Banks, EnumClass.RptFileTypeEnum.RPT, True) = True Then
                 ' Both ranges are inclusive, and the query filters only on branch and city.
                 strQuery = "  select c.name as city ,clg.* from ClearingBanks clg, Cities c " & _
                            " where clg.citycode = c.code and clg.branchcode between " & frmBranch & " and " & toBranch & " and clg.citycode between " & frmCity & " and " & toCity

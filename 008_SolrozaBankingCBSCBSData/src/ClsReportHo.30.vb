@@ -123,7 +123,7 @@ Partial Public Class ClsReportHO
                 blndata = False
                 Return Nothing
             End If
-            If objRpt.GetReport(Report.UserLevelRegister, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
+            If objRpt.GetReport(ReportId.UserLevelRegister, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
                 objRpt.m_Report.Database.Tables(0).SetDataSource(dtRecords)
                 objRpt.m_Report.Subreports.Item("UserLevelRegisterSubA4").Database.Tables(0).SetDataSource(dtUsersInfo)
                 ' Failures while setting header texts are ignored, so a layout without one of
@@ -209,7 +209,7 @@ Partial Public Class ClsReportHO
                 blndata = False
                 Return Nothing
             End If
-            If objRpt.GetReport(Report.BranchStatus, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
+            If objRpt.GetReport(ReportId.BranchStatus, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
                 objRpt.m_Report.Database.Tables(0).SetDataSource(dtRecords)
 
                 Try
@@ -289,7 +289,7 @@ Partial Public Class ClsReportHO
                 blndata = False
                 Return Nothing
             End If
-            If objRpt.GetReport(Report.MobileBakingAlert, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
+            If objRpt.GetReport(ReportId.MobileBakingAlert, EnumClass.RptFileTypeEnum.crReportFileRPT, True) Then
                 With objRpt.m_Report.ReportDefinition
                     objRpt.m_Report.Database.Tables(0).SetDataSource(dtRecords)
                     Try

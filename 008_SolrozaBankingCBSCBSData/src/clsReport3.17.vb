@@ -38,29 +38,29 @@ Partial Public Class clsReport3
             If ((mDetail) Or (mSummry = 1) And (mIncOpeningBal = True)) Then
                 If mSummry = 1 Then
                     If Me.getBankNature = BankNatureEnum.Nepal Then
-                        mFormatID = ReportEnum.rTrialBalanceNepalSummaryWithOpening
+                        mFormatID = ReportId.rTrialBalanceNepalSummaryWithOpening
                     Else
-                        mFormatID = ReportEnum.rTrialBalSummaryWithOpening
+                        mFormatID = ReportId.rTrialBalSummaryWithOpening
                     End If
                 Else
                     If Me.getBankNature = BankNatureEnum.Nepal Then
-                        mFormatID = ReportEnum.rTrialBalanceNepal
+                        mFormatID = ReportId.rTrialBalanceNepal
                     Else
-                        mFormatID = ReportEnum.rTrialBal
+                        mFormatID = ReportId.rTrialBal
                     End If
                 End If
             Else
                 If mSummry = 1 Then
                     If Me.getBankNature = BankNatureEnum.Nepal Then
-                        mFormatID = ReportEnum.rTrialBalanceNepalSummaryWithOutOpening
+                        mFormatID = ReportId.rTrialBalanceNepalSummaryWithOutOpening
                     Else
-                        mFormatID = ReportEnum.rTrialBalSummaryWithOutOpening
+                        mFormatID = ReportId.rTrialBalSummaryWithOutOpening
                     End If
                 Else
                     If Me.getBankNature = BankNatureEnum.Nepal Then
-                        mFormatID = ReportEnum.rTrialBalanceNepalWithOutOpening
+                        mFormatID = ReportId.rTrialBalanceNepalWithOutOpening
                     Else
-                        mFormatID = ReportEnum.rTrialBalWithOutOpening
+                        mFormatID = ReportId.rTrialBalWithOutOpening
                     End If
                 End If
             End If

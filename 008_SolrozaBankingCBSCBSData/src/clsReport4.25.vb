@@ -62,7 +62,7 @@ Partial Public Class clsReport4
 
             ' If the report file cannot be loaded, blnData is False and Nothing is returned.
             ' Callers must check blnData before using the result.
-            If rList.GetReport(EnumReportList.AdvanceInspectionSecDueList, RptFileTypeEnum.Crystal, True) = True Then
+            If rList.GetReport(ReportId.AdvanceInspectionSecDueList, RptFileTypeEnum.Crystal, True) = True Then
 
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' On Oracle the latest stock row is picked by a derived table with a
@@ -215,7 +215,7 @@ Partial Public Class clsReport4
         Dim securiytstrcondn As String = ""
 
         Try
-            If rList.GetReport(EnumReportList.SecurityDueRegister, RptFileTypeEnum.Crystal, True) = True Then
+            If rList.GetReport(ReportId.SecurityDueRegister, RptFileTypeEnum.Crystal, True) = True Then
 
                 ' The default of 2 adds no security type filter. Any other value restricts rows to
                 ' that type.

@@ -58,7 +58,7 @@ Partial Public Class clsReport4
 
             ' If the report template cannot be loaded, Nothing is returned and blnData is left
             ' as passed in.
-            If Not mReport.GetReport(enumReports.HoExtract, EnumClass.RptFileTypeEnum.None, True) Then
+            If Not mReport.GetReport(ReportId.HoExtract, EnumClass.RptFileTypeEnum.None, True) Then
                 GetHoExtract = Nothing
                 Exit Function
             End If

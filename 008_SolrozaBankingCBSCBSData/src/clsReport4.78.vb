@@ -19,7 +19,7 @@ Partial Public Class clsReport4
         Try
             ' If the report file cannot be loaded, this returns Nothing and blnData keeps its
             ' incoming value.
-            If mRptCls.GetReport(EnumReports.Rep_CreditAdvice, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
+            If mRptCls.GetReport(ReportId.Rep_CreditAdvice, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
                 Return Nothing
             End If
             ' A single day equal to the working date reads only dailytransactions. Any other range
@@ -120,7 +120,7 @@ Partial Public Class clsReport4
             End If
             With Me
                 Dim objReportClass As New clsCallReport
-                If objReportClass.GetReport(EnumReports.Rep_SlipBookingData, EnumClass.RptFileTypeEnum.Rpt, True) Then
+                If objReportClass.GetReport(ReportId.Rep_SlipBookingData, EnumClass.RptFileTypeEnum.Rpt, True) Then
                     objReportClass.m_Report.Database.Tables(0).SetDataSource((mTable))
                     Dim txtEName As TextObject
                     ' Header text objects the layout lacks are skipped. The report is still
@@ -158,7 +158,7 @@ Partial Public Class clsReport4
         Dim mRptCls As New clsCallReport
         Dim strCriteria As String = ""
         Try
-            If mRptCls.GetReport(EnumReports.Rep_MofGlobalchqReport, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
+            If mRptCls.GetReport(ReportId.Rep_MofGlobalchqReport, EnumClass.RptFileTypeEnum.Rpt, True) = False Then
                 strError = "Report Not Found"
                 blnData = False
                 Return Nothing

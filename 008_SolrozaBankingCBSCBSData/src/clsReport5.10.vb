@@ -39,7 +39,7 @@ Partial Public Class clsReport5
             ' The template is loaded before the query is built. If it fails to load, the method
             ' returns Nothing and leaves blndata unchanged, so callers should test the result for
             ' Nothing as well as checking blndata.
-            If Not RPTObj.GetReport(EnumReports.CashierwiseSummaryScroll, RptFileTypeEnum.Rpt, True) Then Return Nothing
+            If Not RPTObj.GetReport(ReportId.CashierwiseSummaryScroll, RptFileTypeEnum.Rpt, True) Then Return Nothing
             ' Each column is a correlated subquery that totals one denomination for one cashier in
             ' the same branch. Option 6 gives the "Tak" columns, options 1, 9 and 5 give the "cr"
             ' columns, and options 2, 10 and 8 give the "dr" columns. A row is counted only when

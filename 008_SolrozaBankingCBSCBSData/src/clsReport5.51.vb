@@ -116,7 +116,7 @@ Partial Public Class clsReport5
                     GoTo Exit_Function
                 End If
 
-                If tmpReport.GetReport(eReportNames.BorrAcLedgerSt, EnumClass.RptFileTypeEnum.RPTPreview, True) Then
+                If tmpReport.GetReport(ReportId.BorrAcLedgerSt, EnumClass.RptFileTypeEnum.RPTPreview, True) Then
 
 
                     Try
@@ -216,7 +216,7 @@ Partial Public Class clsReport5
                     GoTo Exit_Function
                 End If
 
-                If tmpReport.GetReport(eReportNames.EVBEFENDailyPos, EnumClass.RptFileTypeEnum.RPTPreview, True) Then
+                If tmpReport.GetReport(ReportId.EVBEFENDailyPos, EnumClass.RptFileTypeEnum.RPTPreview, True) Then
 
                     Try
                         CType(tmpReport.m_Report.ReportDefinition.ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
@@ -356,15 +356,15 @@ Exit_Function:
             ' 320 and the detail sub-report at 346 depend on mDetail being exactly 1.
             If mBankWise = 1 Then
                 If mDetail = 0 Then
-                    mProgID = eReportNames.EVBEFENBorLoanRepaymentSche
+                    mProgID = ReportId.EVBEFENBorLoanRepaymentSche
                 Else
-                    mProgID = eReportNames.BorrLoanRepayScheDetail
+                    mProgID = ReportId.BorrLoanRepayScheDetail
                 End If
             Else
                 If mDetail = 0 Then
-                    mProgID = eReportNames.EVBEFENLoanRepaymentSche
+                    mProgID = ReportId.EVBEFENLoanRepaymentSche
                 Else
-                    mProgID = eReportNames.LoanRepaymentSCheduleEVBEFENDetail
+                    mProgID = ReportId.LoanRepaymentSCheduleEVBEFENDetail
 
                 End If
             End If

@@ -15,7 +15,7 @@ Partial Public Class clsReport5
         Try
             ' If the template cannot be loaded, the function returns Nothing and leaves blndata as
             ' the caller passed it.
-            If clsReportObj.GetReport(ENReportList.INTERESTACCCRUEDREPORT, RptFileTypeEnum.CR_RPT, True) = True Then
+            If clsReportObj.GetReport(ReportId.INTERESTACCCRUEDREPORT, RptFileTypeEnum.CR_RPT, True) = True Then
                 strSQL.Append(" select a.actype,at.accountname,a.acno,a.name, ")
                 ' The caller's base type is one higher than the value stored in accounts.basetype.
                 ' For stored base type 2 the credit columns are aliased to the dr names, so the
@@ -101,9 +101,9 @@ Partial Public Class clsReport5
         Try
             Select Case detailSummary
                 Case 1
-                    iRpttype = ENReportList.InsurancePremiumDetailReport
+                    iRpttype = ReportId.InsurancePremiumDetailReport
                 Case 2
-                    iRpttype = ENReportList.InsurancePremiumSummaryReport
+                    iRpttype = ReportId.InsurancePremiumSummaryReport
             End Select
 
             If clsobj.GetReport(iRpttype, RptFileTypeEnum.CR_RPT, True) Then
@@ -399,7 +399,7 @@ Partial Public Class clsReport5
 
             ' The query is built before the template is checked. If the template does not load,
             ' the function returns Nothing without setting blnData.
-            If clsReportObj.GetReport(ENReportList.InterBankBorrowingReport, RptFileTypeEnum.CR_RPT, True) = True Then
+            If clsReportObj.GetReport(ReportId.InterBankBorrowingReport, RptFileTypeEnum.CR_RPT, True) = True Then
                 ctable = OpenDataTable(strSql, ctable, "", True)
                 If ctable Is Nothing OrElse ctable.Rows.Count = 0 Then
                     blnData = False
@@ -430,7 +430,7 @@ Partial Public Class clsReport5
         Try
             ' When the template does not load, Nothing is returned and blnData keeps the caller's
             ' value.
-            If clsReportObj.GetReport(ENReportList.RatioAnalysisReport, RptFileTypeEnum.CR_RPT, True) = False Then Exit Function
+            If clsReportObj.GetReport(ReportId.RatioAnalysisReport, RptFileTypeEnum.CR_RPT, True) = False Then Exit Function
             ctable = ObjAccount.GetRatioAnalysis
             If ctable Is Nothing OrElse ctable.Rows.Count = 0 Then
                 blnData = False

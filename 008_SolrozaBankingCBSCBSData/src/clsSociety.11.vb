@@ -43,7 +43,7 @@ Partial Public Class clsSociety
             If tblData.Rows.Count <= 0 Then Return Nothing
             ' If the report template cannot be loaded, the function also returns Nothing
             ' without raising an error.
-            If mReport.GetReport(ReportList.SurityForLoanReport, EnumClass.RptFileTypeEnum.Reports, True) = True Then
+            If mReport.GetReport(ReportId.SurityForLoanReport, EnumClass.RptFileTypeEnum.Reports, True) = True Then
                 ' The report binds by column name, so the aliases in both query branches must
                 ' match its fields.
                 mReport.m_Report.Database.Tables(0).SetDataSource(tblData)

@@ -54,7 +54,7 @@ Partial Public Class clsSociety
 
                 If mSummary = False Then
 
-                    blnIsReport = clsReport.GetReport(Reports.SecurityWiseReport, RptFileTypeEnum.Active, True)
+                    blnIsReport = clsReport.GetReport(ReportId.SecurityWiseReport, RptFileTypeEnum.Active, True)
 
                     If blnIsReport Then
 
@@ -74,7 +74,7 @@ Partial Public Class clsSociety
                     End If
                 Else
 
-                    blnIsReport = clsReport.GetReport(Reports.SecurityWiseReportSumm, RptFileTypeEnum.Active, True)
+                    blnIsReport = clsReport.GetReport(ReportId.SecurityWiseReportSumm, RptFileTypeEnum.Active, True)
 
                     If blnIsReport Then
 
@@ -196,11 +196,11 @@ Partial Public Class clsSociety
 
             If mPart = 1 Then
 
-                blnIsReport = clsReport.GetReport(Reports.DemandCollection, RptFileTypeEnum.Active, True)
+                blnIsReport = clsReport.GetReport(ReportId.DemandCollection, RptFileTypeEnum.Active, True)
 
             Else
 
-                blnIsReport = clsReport.GetReport(Reports.DemandCollection2, RptFileTypeEnum.Active, True)
+                blnIsReport = clsReport.GetReport(ReportId.DemandCollection2, RptFileTypeEnum.Active, True)
 
             End If
 
@@ -386,15 +386,15 @@ Partial Public Class clsSociety
 
                 If mDetailSummary Then
                     If mAcSociety = 1 Then
-                        blnIsReport = clsReport.GetReport(Reports.DCRRegister, RptFileTypeEnum.Active, True)
+                        blnIsReport = clsReport.GetReport(ReportId.DCRRegister, RptFileTypeEnum.Active, True)
                     Else
-                        blnIsReport = clsReport.GetReport(Reports.DCRRegister2, RptFileTypeEnum.Active, True)
+                        blnIsReport = clsReport.GetReport(ReportId.DCRRegister2, RptFileTypeEnum.Active, True)
                     End If
                 Else
                     If mAcSociety = 1 Then
-                        blnIsReport = clsReport.GetReport(Reports.DCRRegister3, RptFileTypeEnum.Active, True)
+                        blnIsReport = clsReport.GetReport(ReportId.DCRRegister3, RptFileTypeEnum.Active, True)
                     Else
-                        blnIsReport = clsReport.GetReport(Reports.DCRRegister4, RptFileTypeEnum.Active, True)
+                        blnIsReport = clsReport.GetReport(ReportId.DCRRegister4, RptFileTypeEnum.Active, True)
                     End If
 
                 End If

@@ -22,7 +22,7 @@ Partial Public Class ClsReport2
         Dim Daily As Boolean = False
         Try
             oRptDoc = Nothing
-            If cRep.GetReport(EnumReports.REJECTION_REASON_REPORT, RptFileTypeEnum.RPT, True) Then
+            If cRep.GetReport(ReportId.REJECTION_REASON_REPORT, RptFileTypeEnum.RPT, True) Then
                 ' A range lying wholly on the working date reads DailyTransactions. A range within
                 ' one month of the working year reads that month's table. Any other range reads
                 ' MonthlyTransactions.
@@ -168,7 +168,7 @@ Partial Public Class ClsReport2
         Dim dtTemp As DataTable
 
         Try
-            If cRep.GetReport(EnumReports.RETIRE_EMPLOYEE_AC_LIST, RptFileTypeEnum.RPT2, True) Then
+            If cRep.GetReport(ReportId.RETIRE_EMPLOYEE_AC_LIST, RptFileTypeEnum.RPT2, True) Then
 
                 ' Head office sees every branch. Any other branch sees only its own accounts.
                 If mbranchcode <> HOBRANCHCODE Then

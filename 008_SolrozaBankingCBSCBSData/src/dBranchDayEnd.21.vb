@@ -83,7 +83,7 @@ Partial Public Class dBranchDayEnd
                 Return Nothing
             End If
 
-            If cls.GetReport(enumReportName.BranchWiseDABandCashOnHand, RptFileTypeEnum.Crystal, True) Then
+            If cls.GetReport(ReportId.BranchWiseDABandCashOnHand, RptFileTypeEnum.Crystal, True) Then
                 Try
                     cls.m_Report.OpenSubreport("Report1.rpt").Database.Tables(0).SetDataSource(dtCash)
                 Catch ex As Exception
@@ -265,7 +265,7 @@ Partial Public Class dBranchDayEnd
                 Return Nothing
             End If
 
-            If cls.GetReport(enumReportName.DailyDepositPositionBMA, RptFileTypeEnum.Crystal, True) Then
+            If cls.GetReport(ReportId.DailyDepositPositionBMA, RptFileTypeEnum.Crystal, True) Then
                 Try
                     Dim BankName As String = ""
                     BankName = header.ClientName1 + header.State + header.City + header.ClientName2

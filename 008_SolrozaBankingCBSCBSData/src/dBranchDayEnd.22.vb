@@ -338,7 +338,7 @@ Partial Public Class dBranchDayEnd
             DtFinal.Rows.Add(Dr)
             ' The data source and header texts are set only when GetReport returns True. Otherwise
             ' m_Report is returned without them.
-            If objReport.GetReport(ReportEnum.UnClaimedDepositForRBI, EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
+            If objReport.GetReport(ReportId.UnClaimedDepositForRBI, EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
                 With objReport.m_Report.ReportDefinition
                     ' The DtFinal column names must match the fields of the report's first table.
                     objReport.m_Report.Database.Tables(0).SetDataSource(DtFinal)

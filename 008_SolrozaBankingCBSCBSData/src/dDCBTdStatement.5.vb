@@ -55,7 +55,7 @@ Partial Public Class dDCBTdStatement
             End If
 
 
-            If myRep.GetReport(ReportNames.rptBlank, EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
+            If myRep.GetReport(ReportId.rptBlank, EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
                 myRep.m_Report.Database.Tables(0).SetDataSource(dt)
                 ' The title carries the working date. The transaction date range goes into the
                 ' selection text instead.
@@ -220,13 +220,13 @@ Partial Public Class dDCBTdStatement
             ' Options 0 and 1 share a title but use different templates. Each template must accept
             ' the column set built for its option.
             If mRptOption = 0 Then
-                blnRes = myRep.GetReport(ReportNames.CustomerLiabilityRegister, EnumClass.RptFileTypeEnum.CrystalReport, True)
+                blnRes = myRep.GetReport(ReportId.CustomerLiabilityRegister, EnumClass.RptFileTypeEnum.CrystalReport, True)
                 mReportTitle = "Total Liability Register"
             ElseIf mRptOption = 1 Then
-                blnRes = myRep.GetReport(ReportNames.CustomerTotLiabilitySec, EnumClass.RptFileTypeEnum.CrystalReport, True)
+                blnRes = myRep.GetReport(ReportId.CustomerTotLiabilitySec, EnumClass.RptFileTypeEnum.CrystalReport, True)
                 mReportTitle = "Total Liability Register"
             ElseIf mRptOption = 2 Then
-                blnRes = myRep.GetReport(ReportNames.CustomerTotLiabilityAll, EnumClass.RptFileTypeEnum.CrystalReport, True)
+                blnRes = myRep.GetReport(ReportId.CustomerTotLiabilityAll, EnumClass.RptFileTypeEnum.CrystalReport, True)
                 mReportTitle = "Total Liability Details"
             End If
             If blnRes = True Then

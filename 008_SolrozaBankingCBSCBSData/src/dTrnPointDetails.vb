@@ -125,7 +125,7 @@ Public Class dTrnPointDetails
         Try
             ' Deposit scheme accounts are split per deposit number through DepositMaster. Other
             ' types return 0 as DepositNumber, so both results share the same columns.
-            If pBasetype <> eAccountType.DepositsScheme Then
+            If pBasetype <> BaseTypeEnum.DepositsScheme Then
                 ' Accounts are matched on both account number and branch code.
                 sQuery = " select t.BranchCode ,a.acno ,a.Name ,0 as DepositNumber, sum(NoofUnits) as NoofUnits " & _
                          " from TrnPointDetails t,Accounts a " & _
