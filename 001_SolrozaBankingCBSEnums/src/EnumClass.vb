@@ -164,19 +164,6 @@ Public Class EnumClass
         COMPLETED
     End Enum
 
-    Public Enum AccountStatus
-        Closed
-        Dormant
-        InOperative
-        Operative
-        SuitFiled
-        Decreed
-        Recalled
-        WithdrawalsStopped
-        OperationsStopped
-        Frozen
-    End Enum
-
     Public Enum AccountStatusEnum
         Redeemed
         Active
@@ -229,6 +216,8 @@ Public Class EnumClass
         asPartialFreezed
         asTransactionStopped
         Deleted
+        Recalled
+        heConverted
     End Enum
 
     Public Enum AccountTypeEnum
@@ -241,12 +230,6 @@ Public Class EnumClass
 
     Public Enum AccountTypesEnum
         ToChkForNewCrline
-    End Enum
-
-    Public Enum AccStatusEnum
-        heOpen
-        heClosed
-        heConverted
     End Enum
 
     Public Enum AcFreezEnum
@@ -583,6 +566,7 @@ Public Class EnumClass
         UnAuthorised = 0
         Authorised = 1
         UNAUTHORISED_MODIFIED = 2
+        closingAuthorisation
     End Enum
 
     Public Enum AuthoriseStatusEnum
@@ -1905,14 +1889,11 @@ Public Class EnumClass
         PostDatedPayment
     End Enum
 
-    Public Enum CrDrTypeEnum
-        Transaction
-        Transaction_Trf_Corporation
-    End Enum
-
     Public Enum CrDrTypesEnum
         VirCR
         Debit_Cr
+        Transaction
+        Transaction_Trf_Corporation
     End Enum
 
     Public Enum CreditStatusEnum
@@ -2624,10 +2605,6 @@ Public Class EnumClass
         Deposits
     End Enum
 
-    Public Enum EnumTransProcess
-        Cheque
-    End Enum
-
     Public Enum EnumTranType
         Contra
     End Enum
@@ -2912,6 +2889,16 @@ Public Class EnumClass
         Dishonoured
         Transfer
         Cancelled
+        IBCModified
+        IBCBookSupAuth
+        IBCChqReceived
+        IBCChqRealised
+        IBCChqReturned
+        IBCChqRemitted
+        IBCChqRemitAuth
+        IBCReturned
+        IBCReturnAuth
+        IBCAccepted
     End Enum
 
     Public Enum IBITOrgRespEnum
@@ -3158,16 +3145,10 @@ Public Class EnumClass
         NoPaymentYet
     End Enum
 
-    Public Enum LoanInstallmentType
-        NewBajaj
-    End Enum
-
     Public Enum LoanInstallmentTypeEnum
         EMI
         Multiple
-    End Enum
-
-    Public Enum LoanInstalmentTypeEnum
+        NewBajaj
         Arrears
     End Enum
 
@@ -3785,6 +3766,8 @@ Public Class EnumClass
         prgidDDIssueRegChennai
         prgidddissueregister
         EVBEFENLedgerStatement
+        AccountAuthorize
+        AccountReAuthorize
     End Enum
 
     Public Enum QueryType
@@ -4621,6 +4604,7 @@ Public Class EnumClass
         Transfer
         olddeposit
         PenPayable
+        LoanODCharge
     End Enum
 
     Public Enum TransactionCodesEnum
@@ -4634,6 +4618,10 @@ Public Class EnumClass
         InterestPayable
         OtherChargesPayable
         GLOpening
+        InterestPayCreditedForMember
+        InterestCreditedForMember
+        TDSPayableCreditedEnum
+        InterestPayable_Interest_Adjustment
     End Enum
 
     Public Enum TransactionModeEnum
@@ -4799,13 +4787,6 @@ Public Class EnumClass
         Reject = 2
     End Enum
 
-    Public Enum TransactionsEnum
-        InterestPayCreditedForMember
-        InterestCreditedForMember
-        TDSPayableCreditedEnum
-        InterestPayable_Interest_Adjustment
-    End Enum
-
     Public Enum TransactionStatusEnum
         Active
         Deleted
@@ -4927,10 +4908,6 @@ Public Class EnumClass
         Int7Effect
         Withdrawal
         LockerTrn
-    End Enum
-
-    Public Enum TransCodeEnum
-        LoanODCharge
     End Enum
 
     Public Enum TransferBatchEnum
@@ -5198,6 +5175,7 @@ Public Class EnumClass
         Holiday
         tsCashAuthorisation
         tsRestore
+        Cheque
     End Enum
 
     Public Enum TranStatusEnum
@@ -6368,20 +6346,6 @@ Public Class EnumClass
         ISOResponsed
     End Enum
 
-
-    Public Enum EnIbcStatus
-        IBCModified
-        IBCBookSupAuth
-        IBCChqReceived
-        IBCChqRealised
-        IBCChqReturned
-        IBCChqRemitted
-        IBCChqRemitAuth
-        IBCReturned
-        IBCReturnAuth
-        IBCAccepted
-    End Enum
-
     Public Enum enumPinTypes
         TrnPin
         TrnPin2
@@ -6394,13 +6358,6 @@ Public Class EnumClass
         VchInterestCredit
         VchTermAcDebitInterest
         VchInterestRealisation
-    End Enum
-
-    Public Enum eAuthorised
-        notAuthorised
-        Authorised
-        correction
-        closingAuthorisation
     End Enum
 
     Public Enum EnumAuthorisationStatus
@@ -6849,11 +6806,6 @@ Public Class EnumClass
 
     Public Enum MinBalAppOnDayBegBatchMode
         BalAppOnDayBegin
-    End Enum
-
-    Public Enum ProgIds
-        AccountAuthorize
-        AccountReAuthorize
     End Enum
 
     Public Enum TaxCalcMethod

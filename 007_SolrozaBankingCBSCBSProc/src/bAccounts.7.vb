@@ -103,7 +103,7 @@ Partial Public Class bAccounts
                         If arrstr.Length > 1 Then
                             Dim objRejTrn As New bRejectReasonTrn
                             objRejTrn.TrnDate = dtTrans
-                            objRejTrn.Progid = ProgIds.AccountAuthorize
+                            objRejTrn.Progid = ProgIdEnum.AccountAuthorize
                             objRejTrn.Dailyauto = 0
                             objRejTrn.AcNo = Me.AcNo
                             objRejTrn.CustNo = Me.CustomerNumber
@@ -141,7 +141,7 @@ Partial Public Class bAccounts
                         If arrstr.Length > 1 Then
                             Dim objRejTrn As New bRejectReasonTrn
                             objRejTrn.TrnDate = dtTrans
-                            objRejTrn.Progid = ProgIds.AccountReAuthorize
+                            objRejTrn.Progid = ProgIdEnum.AccountReAuthorize
                             objRejTrn.Dailyauto = 0
                             objRejTrn.AcNo = Me.AcNo
                             objRejTrn.CustNo = Me.CustomerNumber

@@ -55,9 +55,9 @@ Partial Public Class bFDInteresEVBEFEN
                 ' For pIsTDSEntry = -1 the transaction type is not set here.
                 If pIsTDSEntry <> -1 Then
                     If lIntPayableAcc <> lAcNo Then
-                        .TrnType = TransactionsEnum.InterestPayCreditedForMember
+                        .TrnType = TransactionEnum.InterestPayCreditedForMember
                     Else
-                        .TrnType = TransactionsEnum.InterestCreditedForMember
+                        .TrnType = TransactionEnum.InterestCreditedForMember
                     End If
                 End If
 
@@ -118,7 +118,7 @@ Partial Public Class bFDInteresEVBEFEN
                     If pIsTDSEntry <> 1 Then
                         If vblnIsCalledFromDayBegin = True Then
                             If lIntPayableAcc <> lAcNo Then
-                                .TrnType = TransactionsEnum.InterestCreditedForMember
+                                .TrnType = TransactionEnum.InterestCreditedForMember
                                 .AcNo = lIntPayableAcc
                                 .ScrollID = vlngDailyScrollId
                                 If vlngTDBatchNumber <> Nothing Then
@@ -149,7 +149,7 @@ ExitForPaying:
                             .CrDr = TransactionNatureEnum.Debit
                             .DepositNumber = 0
                             .Particulars = " Tax Payable - by party " & objDeposit.Acno & "/" & CStr(objDeposit.DepositNumber)
-                            .TrnType = TransactionsEnum.TDSPayableCreditedEnum
+                            .TrnType = TransactionEnum.TDSPayableCreditedEnum
                             .AcNo = lIntPayableAcc
                             .ScrollID = vlngDailyScrollId
                             If vlngTDBatchNumber <> Nothing Then
@@ -239,7 +239,7 @@ ExitForPaying:
 
                                 .CrDr = TransactionNatureEnum.Credit
                                 .AcNo = aSplitAcNo(i)
-                                .TrnType = TransactionsEnum.InterestCreditedForMember
+                                .TrnType = TransactionEnum.InterestCreditedForMember
                                 .TrnDate = WorkingDate
                                 .Amount = lCurAmount
 
@@ -269,7 +269,7 @@ ExitForPaying:
                                     ' captured after the first insert when field 9 is blank.
                                     .AcNo = pAcNo
                                     .DepositNumber = objDeposit.DepositNumber
-                                    .TrnType = TransactionsEnum.InterestPayable_Interest_Adjustment
+                                    .TrnType = TransactionEnum.InterestPayable_Interest_Adjustment
 
                                     If Trim(aSplitNarration(i)) = "" Then
                                         .Particulars = pAcqName
@@ -291,7 +291,7 @@ ExitForPaying:
                                     aAcNoPCT = aAcNoPCT & aSplitAcNo(i) & "=" & aSplitPCT(i) & " / "
                                 End If
 
-                                .TrnType = TransactionsEnum.InterestCreditedForMember
+                                .TrnType = TransactionEnum.InterestCreditedForMember
 
 NextAccount:
                             Next
@@ -336,7 +336,7 @@ ExitForNonCumm:
                                     .Amount = lCurTotAmount
                                     .CrDr = TransactionNatureEnum.Debit
                                     .Particulars = aAcNoPCT & "- Interest distributed into" & aAcNoPCT
-                                    .TrnType = TransactionsEnum.InterestPayCreditedForMember
+                                    .TrnType = TransactionEnum.InterestPayCreditedForMember
                                     .TrnProcessType = TransProcessEnum.InterestProcessing
                                     If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     End If
@@ -385,7 +385,7 @@ ExitForProc:
 
                     With objTrans
                         .CrDr = TransactionNatureEnum.Debit
-                        .TrnType = TransactionsEnum.InterestCreditedForMember
+                        .TrnType = TransactionEnum.InterestCreditedForMember
                         .AcNo = lIntPaidAcc
                         .DepositNumber = objDeposit.DepositNumber
                         .TrnDate = WorkingDate

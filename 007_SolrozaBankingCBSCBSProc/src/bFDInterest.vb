@@ -371,7 +371,7 @@ Partial Public Class bFDInterest
 
                             If IsCalledFromDayBeging Then
                                 objDTran = New dAccounts
-                                rsCurAc = objDTran.GetListByAcTypeFordepositFromDayBegin(TmpFrAcType, TmpFrAcType, tmpFrBrnch, tmpFrBrnch, mvarFromAc, mvarToAc, CurCode, Solroza.Banking.CBS.Enums.EnumClass.AccountStatus.Closed, IntDate, True, dtMainYearEndDate)
+                                rsCurAc = objDTran.GetListByAcTypeFordepositFromDayBegin(TmpFrAcType, TmpFrAcType, tmpFrBrnch, tmpFrBrnch, mvarFromAc, mvarToAc, CurCode, Solroza.Banking.CBS.Enums.EnumClass.AccountStatusEnum.AccountClosed, IntDate, True, dtMainYearEndDate)
 
                             Else
                                 ' Both bounds zero means no account range, so every account of the

@@ -1176,7 +1176,7 @@ Public Class bForwardBooking
                 isValidGeneral = False
                 Exit Function
             End If
-            If Me.CrDr < CrDrTypeEnum.Transaction Or Me.CrDr > CrDrTypeEnum.Transaction_Trf_Corporation Then
+            If Me.CrDr < CrDrTypesEnum.Transaction Or Me.CrDr > CrDrTypesEnum.Transaction_Trf_Corporation Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0300") & "|"    'Invalid Credit Debit Indicator
                 isValidGeneral = False
                 Exit Function

@@ -587,7 +587,7 @@ Cont:
                         .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
                         .VoucherType = VoucherTypesEnum.CashVoucher
-                        .TrnProcessType = EnumTransProcess.Cheque
+                        .TrnProcessType = TransProcessEnum.Cheque
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
                         ' The insert fills in ScrollID and TDBatchNumber. Reading them back lets
                         ' the credit leg below go in under the same numbers as this debit.
@@ -626,7 +626,7 @@ Cont:
                         .SystemGenerated = YesNoEnum.Yes
                         .VoucherTakenFrom = EnumModuleIDS.m_DayEndSweepmgmnt
                         .VoucherType = VoucherTypesEnum.CashVoucher
-                        .TrnProcessType = EnumTransProcess.Cheque
+                        .TrnProcessType = TransProcessEnum.Cheque
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End With

@@ -365,7 +365,7 @@ Partial Public Class bibc
                     Return pStr
                 End If
 
-                If Me.Status = EnIbcStatus.IBCAccepted Then
+                If Me.Status = IBCStatusEnum.IBCAccepted Then
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1419") & " - " & Me.acceptancedate & "|"
                 Else
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1420") & "|"
@@ -424,7 +424,7 @@ Partial Public Class bibc
                     Return pStr
                 End If
 
-                If Me.Status = EnIbcStatus.IBCChqRemitted Then
+                If Me.Status = IBCStatusEnum.IBCChqRemitted Then
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1431") & "|"
                 Else
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1432") & "|"

@@ -300,9 +300,9 @@ Public Class bLoanODChargesHistory
                         ErrorStr = ""
                         ' The credit to profit and loss is only attempted after the debit to the
                         ' borrower is saved.
-                        If sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Debit, lAcno, ldrRow("Acno"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.OTHERSVOUCHER) Then
+                        If sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Debit, lAcno, ldrRow("Acno"), TransactionCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.OTHERSVOUCHER) Then
                             lAcno = "Cr PL for Loan Overdue Charge For A/c " & ldrRow("ACNo")
-                            Call sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Credit, lAcno, ldrRow("PLAcNo"), TransCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.TransferVoucher)
+                            Call sSaveDailyTrn(ChargeAmount, TransactionNatureEnum.Credit, lAcno, ldrRow("PLAcNo"), TransactionCodeEnum.LoanODCharge, lAcType, VoucherTypesEnum.TransferVoucher)
                         End If
                     End If
                 End If

@@ -307,7 +307,7 @@ Partial Public Class bNewDate
                             ' date matches the first returned instalment. Otherwise the stored
                             ' value is kept.
                             If .NextInstDate = AA.Rows(0)!InstalmentDate Then
-                                If BLoan.InstallmentType = LoanInstallmentType.NewBajaj Then
+                                If BLoan.InstallmentType = LoanInstallmentTypeEnum.NewBajaj Then
 
                                     If BJA Then
                                         .DuePrinciple = objNewDate.GetDuePrinciple(.Acno, AA.Rows(0)!SerialNo, 0)

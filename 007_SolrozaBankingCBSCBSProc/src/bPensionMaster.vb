@@ -622,7 +622,7 @@ Public Class bPensionMaster
             dr("Status") = IIf(Status <= 0, DBNull.Value, Status)
             ' CloseReason is written only while a closing awaits approval. In every other state
             ' the column keeps what the row already held.
-            If Authorised = EnumClass.eAuthorised.closingAuthorisation Then
+            If Authorised = EnumClass.AuthorisedEnum.closingAuthorisation Then
                 dr("CloseReason") = IIf(String.IsNullOrEmpty(CloseReason) OrElse CloseReason.Trim = "", DBNull.Value, CloseReason.Trim)
             End If
             ' A zero or negative total is stored as NULL.
@@ -693,11 +693,11 @@ Public Class bPensionMaster
                         ErrorStr = "Error occured while saving record into history"
                         Return False
                     End If
-                    Authorised = EnumClass.eAuthorised.correction
+                    Authorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED
                 End If
             ElseIf UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' A new record always starts as a pending entry, whatever Authorised was set to.
-                Authorised = EnumClass.eAuthorised.notAuthorised
+                Authorised = EnumClass.AuthorisedEnum.UnAuthorised
             End If
 
             ' Must follow RecordChanges, because FillRs overwrites the stored values in rsMain
@@ -715,7 +715,7 @@ Public Class bPensionMaster
     End Function
     Public Function ClosePension() As Boolean
         Try
-            Authorised = EnumClass.eAuthorised.closingAuthorisation
+            Authorised = EnumClass.AuthorisedEnum.closingAuthorisation
             ' Closing skips history and keeps Authorised at closingAuthorisation through
             ' InsertUpdateRecord. Nothing in this class sets the flag back to True, so later
             ' updates through the same instance also skip history.
@@ -807,7 +807,7 @@ Public Class bPensionMaster
                     ErrorStr = ErrorStr & "PPONo already exists|"
                 End If
             Else
-                If Authorised <> EnumClass.eAuthorised.Authorised Then
+                If Authorised <> EnumClass.AuthorisedEnum.Authorised Then
                     ErrorStr = ErrorStr & "Record is not authorised.|"
                 End If
             End If
@@ -892,15 +892,15 @@ Public Class bPensionMaster
 
             dr = rs.Rows(0)
             ' A NULL Authorised counts as a pending new entry.
-            iAuthorised = IIf(IsDBNull(dr("Authorised")), EnumClass.eAuthorised.notAuthorised, dr("Authorised"))
+            iAuthorised = IIf(IsDBNull(dr("Authorised")), EnumClass.AuthorisedEnum.UnAuthorised, dr("Authorised"))
 
-            If iAuthorised = EnumClass.eAuthorised.Authorised Then
+            If iAuthorised = EnumClass.AuthorisedEnum.Authorised Then
                 ErrorStr = "Record is already authorised."
                 Return False
             End If
 
-            If iAuthorised = EnumClass.eAuthorised.notAuthorised Then 'ENTRY 
-                iSupervisor = IIf(IsDBNull(dr("EntryOpr")), EnumClass.eAuthorised.notAuthorised, dr("EntryOpr"))
+            If iAuthorised = EnumClass.AuthorisedEnum.UnAuthorised Then 'ENTRY 
+                iSupervisor = IIf(IsDBNull(dr("EntryOpr")), EnumClass.AuthorisedEnum.UnAuthorised, dr("EntryOpr"))
                 ' Maker-checker rule: the supervisor set on this object must differ from the
                 ' operator stored with the record. Otherwise nothing is saved.
                 If EntrySpr = iSupervisor Then
@@ -910,12 +910,12 @@ Public Class bPensionMaster
                     dr("EntrySpr") = EntrySpr
                     dr("EntryAuthoNode") = EntryAuthoNode
                     dr("EntryAuthoDate") = EntryAuthoDate
-                    dr("Authorised") = EnumClass.eAuthorised.Authorised
+                    dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
                 End If
 
-            ElseIf iAuthorised = EnumClass.eAuthorised.correction Then ' CORRECTION
+            ElseIf iAuthorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED Then ' CORRECTION
 
-                iSupervisor = IIf(IsDBNull(dr("CorrOpr")), EnumClass.eAuthorised.notAuthorised, dr("CorrOpr"))
+                iSupervisor = IIf(IsDBNull(dr("CorrOpr")), EnumClass.AuthorisedEnum.UnAuthorised, dr("CorrOpr"))
                 If CorrSpr = iSupervisor Then
                     ErrorStr = "Correction operator and supervisor can not be same."
                     Return False
@@ -923,11 +923,11 @@ Public Class bPensionMaster
                     dr("CorrSpr") = CorrSpr
                     dr("CorrAuthoNode") = CorrAuthoNode
                     dr("CorrAuthoDate") = CorrAuthoDate
-                    dr("Authorised") = EnumClass.eAuthorised.Authorised
+                    dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
                 End If
 
-            ElseIf iAuthorised = EnumClass.eAuthorised.closingAuthorisation Then
-                iSupervisor = IIf(IsDBNull(dr("ClosingOpr")), EnumClass.eAuthorised.notAuthorised, dr("ClosingOpr"))
+            ElseIf iAuthorised = EnumClass.AuthorisedEnum.closingAuthorisation Then
+                iSupervisor = IIf(IsDBNull(dr("ClosingOpr")), EnumClass.AuthorisedEnum.UnAuthorised, dr("ClosingOpr"))
                 If ClosingSpr = iSupervisor Then
                     ErrorStr = "Closing operator and supervisor can not be same."
                     Return False
@@ -935,7 +935,7 @@ Public Class bPensionMaster
                     dr("ClosingSpr") = ClosingSpr
                     dr("ClosingAuthoNode") = ClosingAuthoNode
                     dr("ClosingAuthoDate") = ClosingAuthoDate
-                    dr("Authorised") = EnumClass.eAuthorised.Authorised
+                    dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
                     ' Only approval of a closing changes Status. Entry and correction approvals
                     ' leave it as stored.
                     dr("Status") = EnumClass.StatusEnum.Closed
@@ -949,7 +949,7 @@ Public Class bPensionMaster
 
             ' The correction batch is updated only after the record save succeeds. A failed save
             ' leaves history untouched.
-            If iAuthorised = EnumClass.eAuthorised.correction Then
+            If iAuthorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED Then
 
                 oHistory = New dChangeHistory()
                 Dim rsHistory As DataTable
@@ -961,7 +961,7 @@ Public Class bPensionMaster
                     iBatchID = CInt(rsHistory.Rows(0)("BatchId"))
                 End If
 
-                oHistory.UpdateCorrectionBatch(iBatchID, EnumClass.eAuthorised.notAuthorised, CorrSpr, "", False)
+                oHistory.UpdateCorrectionBatch(iBatchID, EnumClass.AuthorisedEnum.UnAuthorised, CorrSpr, "", False)
 
             End If
 
@@ -990,23 +990,23 @@ Public Class bPensionMaster
             End If
 
             dr = rs.Rows(0)
-            iAuthorised = IIf(IsDBNull(dr("Authorised")), EnumClass.eAuthorised.notAuthorised, dr("Authorised"))
+            iAuthorised = IIf(IsDBNull(dr("Authorised")), EnumClass.AuthorisedEnum.UnAuthorised, dr("Authorised"))
 
-            If iAuthorised = EnumClass.eAuthorised.Authorised Then
+            If iAuthorised = EnumClass.AuthorisedEnum.Authorised Then
                 ErrorStr = "Record is already authorised."
                 Return False
             End If
 
             ' A rejected new entry is not deleted. It is marked authorised and closed so it no
             ' longer waits for approval.
-            If iAuthorised = EnumClass.eAuthorised.notAuthorised Then 'ENTRY
+            If iAuthorised = EnumClass.AuthorisedEnum.UnAuthorised Then 'ENTRY
                 dr("EntrySpr") = EntrySpr
                 dr("EntryAuthoNode") = EntryAuthoNode
                 dr("EntryAuthoDate") = EntryAuthoDate
-                dr("Authorised") = EnumClass.eAuthorised.Authorised
+                dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
                 dr("Status") = EnumClass.StatusEnum.Closed
 
-            ElseIf iAuthorised = EnumClass.eAuthorised.correction Then 'CORRECTION
+            ElseIf iAuthorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED Then 'CORRECTION
 
                 dr("CorrSpr") = CorrSpr
                 dr("CorrAuthoNode") = CorrAuthoNode
@@ -1014,19 +1014,19 @@ Public Class bPensionMaster
                 ' A rejected correction is marked authorised here, and the old field values are
                 ' restored from history below, so the saved row returns to its pre-correction
                 ' state.
-                dr("Authorised") = EnumClass.eAuthorised.Authorised
+                dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
 
-            ElseIf iAuthorised = EnumClass.eAuthorised.closingAuthorisation Then 'CLOSING
+            ElseIf iAuthorised = EnumClass.AuthorisedEnum.closingAuthorisation Then 'CLOSING
                 dr("ClosingSpr") = ClosingSpr
                 dr("ClosingAuthoNode") = ClosingAuthoNode
                 dr("ClosingAuthoDate") = ClosingAuthoDate
-                dr("Authorised") = EnumClass.eAuthorised.Authorised
+                dr("Authorised") = EnumClass.AuthorisedEnum.Authorised
                 ' A rejected closing keeps the stored Status and clears the reason entered with
                 ' the request.
                 dr("CloseReason") = ""
             End If
 
-            If iAuthorised = EnumClass.eAuthorised.correction Then 'update old data if it is correction
+            If iAuthorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED Then 'update old data if it is correction
                 oHistory = New dChangeHistory()
                 Dim rsHistory As DataTable
 
@@ -1078,8 +1078,8 @@ Public Class bPensionMaster
             End If
             ' oHistory is created only in the correction branch above, which is the same condition
             ' as here.
-            If iAuthorised = EnumClass.eAuthorised.correction Then
-                oHistory.UpdateCorrectionBatch(iBatchID, EnumClass.eAuthorised.notAuthorised, CorrSpr, "", False)
+            If iAuthorised = EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED Then
+                oHistory.UpdateCorrectionBatch(iBatchID, EnumClass.AuthorisedEnum.UnAuthorised, CorrSpr, "", False)
             End If
             Return True
         Catch ex As Exception

@@ -97,7 +97,7 @@ Partial Public Class bibc
 						' Only acceptance marks the bill modified. Lodgement leaves the status
 						' column as it was.
 						If OperationType = EnIBcOperationType.IbcInstrumentAcceptance Then
-							.Rows(0)("status") = EnIbcStatus.IBCModified
+							.Rows(0)("status") = IBCStatusEnum.IBCModified
 						End If
 						' Written only when the table has this column, so tables without it do not
 						' raise an error.
@@ -119,7 +119,7 @@ Partial Public Class bibc
 					Case EnIBcOperationType.IbcSupervisorAuthorisation
 						.Rows(0)("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
 						.Rows(0)("isBookingAuthorised") = 1S
-						.Rows(0)("status") = EnIbcStatus.IBCBookSupAuth
+						.Rows(0)("status") = IBCStatusEnum.IBCBookSupAuth
 					Case EnIBcOperationType.IbcDeleteSupervisorAuthorisation
 						.Rows(0)("status") = 9
 						.Rows(0)("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
@@ -154,7 +154,7 @@ Partial Public Class bibc
 						If recchequeby <> 2 Then
 							.Rows(0)("isChqRealised") = .Rows(0)("isChqReceived")
 							.Rows(0)("RealiseDate") = FetchWorkingDate(BranchCode)
-							.Rows(0)("status") = EnIbcStatus.IBCChqReceived
+							.Rows(0)("status") = IBCStatusEnum.IBCChqReceived
 						End If
 						' Direct-party receipts are authorised in the same step, so the receipt,
 						' its authorisation and the status are all written together.
@@ -163,7 +163,7 @@ Partial Public Class bibc
 							.Rows(0)("RecSupervisor") = IIf(recsupervisor = 0, DBNull.Value, recsupervisor)
 							.Rows(0)("isChqRealisedAuthorised") = IIf(isChqRealisedAuthorised = 0, DBNull.Value, isChqRealisedAuthorised)
 							.Rows(0)("ischqreceivedauthorised") = 1S
-							.Rows(0)("status") = EnIbcStatus.IBCChqReceived
+							.Rows(0)("status") = IBCStatusEnum.IBCChqReceived
 						End If
 
 					Case EnIBcOperationType.ChqreceivedAuth
@@ -176,7 +176,7 @@ Partial Public Class bibc
 						End If
 						.Rows(0)("ischqreceivedauthorised") = IsChqReceivedAuthorised
 						.Rows(0)("ischqreceived") = isChqReceived
-						.Rows(0)("status") = EnIbcStatus.IBCChqReceived
+						.Rows(0)("status") = IBCStatusEnum.IBCChqReceived
 					Case EnIBcOperationType.IBcChequeRecDelAuth
 						.Rows(0)("ChequeReceivedAuthorised") = IIf(chequereceivedauthorised = 0, DBNull.Value, chequereceivedauthorised)
 						.Rows(0)("RecSupervisor") = IIf(recsupervisor = 0, DBNull.Value, recsupervisor)
@@ -197,7 +197,7 @@ Partial Public Class bibc
 						' DataTable column lookup ignores case, so this sets the same column as
 						' the copy above, and the flag ends as 1 either way.
 						.Rows(0)("ischqrealised") = 1S
-						.Rows(0)("status") = EnIbcStatus.IBCChqRealised
+						.Rows(0)("status") = IBCStatusEnum.IBCChqRealised
 					Case EnIBcOperationType.IBcChequeReturned
 						' Here the mapping runs the other way: DBNull becomes 0 rather than 0
 						' becoming DBNull.
@@ -209,7 +209,7 @@ Partial Public Class bibc
 							.Rows(0)("isChqRealisedAuthorised") = IIf(isChqRealisedAuthorised = 0, DBNull.Value, isChqRealisedAuthorised)
 						End If
 						.Rows(0)("ischqrealisedauthorised") = 1S
-						.Rows(0)("status") = EnIbcStatus.IBCChqReturned
+						.Rows(0)("status") = IBCStatusEnum.IBCChqReturned
 					Case EnIBcOperationType.IBcChequeCanceled
 						.Rows(0)("CancelledOperator") = IIf(cancelledoperator = 0, DBNull.Value, cancelledoperator)
 						.Rows(0)("ischqcanceled") = 1S
@@ -221,7 +221,7 @@ Partial Public Class bibc
 						' Undoing a cancellation clears the cancelled flag and marks the bill
 						' modified.
 						.Rows(0)("ischqcanceled") = 0
-						.Rows(0)("status") = EnIbcStatus.IBCModified
+						.Rows(0)("status") = IBCStatusEnum.IBCModified
 					Case EnIBcOperationType.ChqRemittance
 						.Rows(0)("RemmittanceDate") = IIf(IsDateNull(remmittancedate), DBNull.Value, remmittancedate)
 						' If no remittance date was supplied, the branch working date is used. It
@@ -248,20 +248,20 @@ Partial Public Class bibc
 						.Rows(0)("RemtRemark") = IIf(remtremark = "", DBNull.Value, remtremark)
 						.Rows(0)("VoucherNumber") = IIf(VoucherNumber = 0, DBNull.Value, VoucherNumber)
 						.Rows(0)("ischqremitted") = 1S
-						.Rows(0)("status") = EnIbcStatus.IBCChqRemitted
+						.Rows(0)("status") = IBCStatusEnum.IBCChqRemitted
 
 					Case EnIBcOperationType.ChqRemittanceAuth
 						.Rows(0)("RemtSupervisor") = IIf(remtsupervisor = 0, DBNull.Value, remtsupervisor)
 						.Rows(0)("RealiseNode") = IIf(RealiseNode = 0, DBNull.Value, RealiseNode)
 						.Rows(0)("remittanceauthorised") = 1S
-						.Rows(0)("status") = EnIbcStatus.IBCChqRemitAuth
+						.Rows(0)("status") = IBCStatusEnum.IBCChqRemitAuth
 
 					Case EnIBcOperationType.IBcReturn
 						.Rows(0)("ReturnNode") = IIf(returnnode = 0, DBNull.Value, returnnode)
 						.Rows(0)("Returnoperator") = IIf(returnoperator = 0, DBNull.Value, returnoperator)
 						.Rows(0)("ReturnReason") = IIf(ReturnReason = 0, DBNull.Value, ReturnReason)
 						.Rows(0)("ReturnReason") = IIf(ReturnReason = 0, DBNull.Value, ReturnReason)
-						.Rows(0)("status") = EnIbcStatus.IBCReturned
+						.Rows(0)("status") = IBCStatusEnum.IBCReturned
 						.Rows(0)("isbookingauthorised") = 1S
 						.Rows(0)("ReturnChgReq") = IIf(ReturnChgReq = 0, DBNull.Value, ReturnChgReq)
 						.Rows(0)("PatternNo") = IIf(PatternNo = "", DBNull.Value, PatternNo)
@@ -272,12 +272,12 @@ Partial Public Class bibc
 						.Rows(0)("ChargesAmt") = IIf(ChargesAmt = 0, DBNull.Value, ChargesAmt)
 					Case EnIBcOperationType.IBcReturnAuth
 						.Rows(0)("ReturnSupervisor") = IIf(returnsupervisor = 0, DBNull.Value, returnsupervisor)
-						.Rows(0)("status") = EnIbcStatus.IBCReturnAuth
+						.Rows(0)("status") = IBCStatusEnum.IBCReturnAuth
 						.Rows(0)("isbookingauthorised") = 1S
 						.Rows(0)("OverdueDate") = IIf(IsDateNull(overduedate), DBNull.Value, overduedate)
 					Case EnIBcOperationType.IBcDeleteReturnAuth
 						.Rows(0)("ReturnSupervisor") = IIf(returnsupervisor = 0, DBNull.Value, returnsupervisor)
-						.Rows(0)("status") = EnIbcStatus.IBCBookSupAuth
+						.Rows(0)("status") = IBCStatusEnum.IBCBookSupAuth
 						' Undoing return authorisation puts the bill back to booking-authorised
 						' status. The return fields are set to 0, not DBNull.
 						.Rows(0)("ReturnReason") = 0
@@ -286,11 +286,11 @@ Partial Public Class bibc
 					Case EnIBcOperationType.IBcAcceptance
 
 						.Rows(0)("AcceptanceDate") = IIf(IsDateNull(acceptancedate), DBNull.Value, acceptancedate)
-						.Rows(0)("status") = EnIbcStatus.IBCAccepted
+						.Rows(0)("status") = IBCStatusEnum.IBCAccepted
 					Case EnIBcOperationType.IBcDelChqRemit
 						' Undoing a remittance restores the return-authorised status and clears
 						' the remitted flag.
-						.Rows(0)("status") = EnIbcStatus.IBCReturnAuth
+						.Rows(0)("status") = IBCStatusEnum.IBCReturnAuth
 						.Rows(0)("isChqRemitted") = 0
 				End Select
 			End With

@@ -314,9 +314,9 @@ Partial Public Class uDailyTransactions
                 .BranchCode = Accounts.BranchCode
                 .Acno = Accounts.AcNo
                 If Not pIsFDRenewal Then
-                    .Status = AccStatusEnum.heOpen
+                    .Status = AccountStatusEnum.OpenAccount
                 Else
-                    .Status = AccStatusEnum.heClosed
+                    .Status = AccountStatusEnum.AccountClosed
                 End If
 
                 .ClosingAmount = 0
@@ -382,7 +382,7 @@ Partial Public Class uDailyTransactions
                     ' replaces the new deposit's fields held there. The old deposit is then
                     ' marked Converted.
                     If .GetRecord(ConvFromAcNo, lngACNo, Nothing, Nothing, 0, 0) Then
-                        .Status = AccStatusEnum.heConverted
+                        .Status = AccountStatusEnum.heConverted
                         AddNewDeposit = .InsertUpdateRecord(DataUpdateEnum.Update)
                         If AddNewDeposit = False Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0243") & "|"

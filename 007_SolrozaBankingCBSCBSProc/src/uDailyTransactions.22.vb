@@ -297,7 +297,7 @@ Partial Public Class uDailyTransactions
                             If Me.Accounts.LoanDetails.InstalmentAmount <> 0 Then
                                 'Calculate InstalmentsPAID to be updated after reversing this transaction
 
-                                If Me.Accounts.LoanDetails.InstallmentType = LoanInstalmentTypeEnum.Arrears Then
+                                If Me.Accounts.LoanDetails.InstallmentType = LoanInstallmentTypeEnum.Arrears Then
 
                                     ' Arrears loans count every due and received component, and
                                     ' other loans count principal only.

@@ -195,9 +195,9 @@ Partial Public Class ClsReport1
                 ' Only the two enum members add a status clause. Any other limitStatus value adds
                 ' none, so limits of every status are listed.
                 Select Case limitStatus
-                    Case AccountStatus.Operative
+                    Case AccountStatusEnum.Operative
                         strQuery = strQuery & "and NVL(l.status,0) = " & limitStatus
-                    Case AccountStatus.Closed
+                    Case AccountStatusEnum.AccountClosed
                         strQuery = strQuery & "and NVL(l.status,0) = " & limitStatus
                 End Select
                 ' A value of 3 means every TodAtInt value is listed. This query compares
@@ -232,9 +232,9 @@ Partial Public Class ClsReport1
                             & " and l.acno between " & mStartAcNo & " and " & mEndAcNo & " " _
                             & strLimitDate & ""
                 Select Case limitStatus
-                    Case AccountStatus.Operative
+                    Case AccountStatusEnum.Operative
                         strQuery = strQuery & "and IsNull(l.status,0) = " & limitStatus
-                    Case AccountStatus.Closed
+                    Case AccountStatusEnum.AccountClosed
                         strQuery = strQuery & "and IsNull(l.status,0) = " & limitStatus
                 End Select
                 If mLimitType <> 3 Then strQuery = strQuery & " and l.TodAtInt = " & mLimitType & ""
@@ -264,9 +264,9 @@ Partial Public Class ClsReport1
                               & " and l.acno between " & mStartAcNo & " and " & mEndAcNo & " " _
                               & strLimitDate & " "
                 Select Case limitStatus
-                    Case AccountStatus.Operative
+                    Case AccountStatusEnum.Operative
                         strRenewLimitStr = strRenewLimitStr & "and " & GetIsNullForSQL() & "(l.status,0) = " & limitStatus
-                    Case AccountStatus.Closed
+                    Case AccountStatusEnum.AccountClosed
                         strRenewLimitStr = strRenewLimitStr & "and " & GetIsNullForSQL() & "(l.status,0) = " & limitStatus
                 End Select
                 If mLimitType <> 3 Then strRenewLimitStr = strRenewLimitStr & " and " & GetIsNullForSQL() & "(l.TodAtInt,0) = " & mLimitType & ""

@@ -629,7 +629,7 @@ Partial Public Class clsReport3
 
             ' The enum value is written into the SQL text as its number. Only accounts whose
             ' status equals it exactly are listed.
-            mSqlQuery = "select 14 as sr,acno,null as renewaldate,clearbalance as ref from accountmaster where acno in (select acno from accounts where acno in(" & strAccNos & ") and status =" & AccountStatus.Dormant & ")"
+            mSqlQuery = "select 14 as sr,acno,null as renewaldate,clearbalance as ref from accountmaster where acno in (select acno from accounts where acno in(" & strAccNos & ") and status =" & AccountStatusEnum.dormantAccounts & ")"
             AddToLog("getCustAlert", mSqlQuery)
             dtData2 = OpenDataTable(mSqlQuery, "", True)
             If dtData2.Rows.Count > 0 Then
@@ -652,7 +652,7 @@ Partial Public Class clsReport3
             End If
 
 
-            mSqlQuery = "select 15 as sr,acno,null as renewaldate,clearbalance as ref from accountmaster where acno in (select acno from accounts where acno in(" & strAccNos & ") and status =" & AccountStatus.WithdrawalsStopped & ")"
+            mSqlQuery = "select 15 as sr,acno,null as renewaldate,clearbalance as ref from accountmaster where acno in (select acno from accounts where acno in(" & strAccNos & ") and status =" & AccountStatusEnum.WithdrawalStopped & ")"
             AddToLog("getCustAlert", mSqlQuery)
             dtData2 = OpenDataTable(mSqlQuery, "", True)
             If dtData2.Rows.Count > 0 Then

@@ -117,18 +117,18 @@ Partial Public Class dCustomerAlerts
                     ' date, the change is reported as a return to Operative.
                     If dtResults.Rows(intCount).IsNull("OperativeMarkdOn") = False AndAlso dtResults.Rows(intCount).Item("OperativeMarkdOn") = dWorkingDate Then
                         If Val(dtResults.Rows(intCount).Item("IsDormant").ToString) = 1 Then
-                            strOldStatus = getStatusDescr(EnumClass.AccountStatus.Dormant)
+                            strOldStatus = getStatusDescr(EnumClass.AccountStatusEnum.dormantAccounts)
                         Else
-                            strOldStatus = getStatusDescr(EnumClass.AccountStatus.InOperative)
+                            strOldStatus = getStatusDescr(EnumClass.AccountStatusEnum.InOperativeAccount)
                         End If
-                        strNewStatus = getStatusDescr(EnumClass.AccountStatus.Operative)
+                        strNewStatus = getStatusDescr(EnumClass.AccountStatusEnum.Operative)
                     ElseIf dtResults.Rows(intCount).IsNull("InOperativeMarkedOn") = False AndAlso dtResults.Rows(intCount).Item("InOperativeMarkedOn") = dWorkingDate Then
                         If Val(dtResults.Rows(intCount).Item("IsDormant").ToString) = 1 Then
-                            strNewStatus = getStatusDescr(EnumClass.AccountStatus.Dormant)
+                            strNewStatus = getStatusDescr(EnumClass.AccountStatusEnum.dormantAccounts)
                         Else
-                            strNewStatus = getStatusDescr(EnumClass.AccountStatus.InOperative)
+                            strNewStatus = getStatusDescr(EnumClass.AccountStatusEnum.InOperativeAccount)
                         End If
-                        strOldStatus = getStatusDescr(EnumClass.AccountStatus.Operative)
+                        strOldStatus = getStatusDescr(EnumClass.AccountStatusEnum.Operative)
                     End If
                 Else
                     strOldStatus = getStatusDescr(pOldStatus)
@@ -343,16 +343,16 @@ Partial Public Class dCustomerAlerts
     Private Function getStatusDescr(ByVal pStatus As Short) As String
         Try
             Select Case pStatus
-                Case EnumClass.AccountStatus.Operative : Return "Operative"
-                Case EnumClass.AccountStatus.InOperative : Return "In-Operative"
-                Case EnumClass.AccountStatus.Dormant : Return "Dormant"
-                Case EnumClass.AccountStatus.SuitFiled : Return "Suit-Filed"
-                Case EnumClass.AccountStatus.Decreed : Return "Decreed"
-                Case EnumClass.AccountStatus.Recalled : Return "Re-Called"
-                Case EnumClass.AccountStatus.WithdrawalsStopped : Return "Withdrawals Stopped"
-                Case EnumClass.AccountStatus.OperationsStopped : Return "Operations Stopped"
-                Case EnumClass.AccountStatus.Closed : Return "Closed"
-                Case EnumClass.AccountStatus.Frozen : Return "Frozen"
+                Case EnumClass.AccountStatusEnum.Operative : Return "Operative"
+                Case EnumClass.AccountStatusEnum.InOperativeAccount : Return "In-Operative"
+                Case EnumClass.AccountStatusEnum.dormantAccounts : Return "Dormant"
+                Case EnumClass.AccountStatusEnum.SuitFile : Return "Suit-Filed"
+                Case EnumClass.AccountStatusEnum.Decree : Return "Decreed"
+                Case EnumClass.AccountStatusEnum.Recalled : Return "Re-Called"
+                Case EnumClass.AccountStatusEnum.WithdrawalStopped : Return "Withdrawals Stopped"
+                Case EnumClass.AccountStatusEnum.OperationsStopped : Return "Operations Stopped"
+                Case EnumClass.AccountStatusEnum.AccountClosed : Return "Closed"
+                Case EnumClass.AccountStatusEnum.Frozen : Return "Frozen"
                 Case Else
                     If dtStatus Is Nothing Then
                         'Fetching custom statuses if any

@@ -88,11 +88,11 @@ Public Class dIMFCode : Inherits DataCommon
             Dim sSQL As String
             If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' On Oracle both sides are upper-cased, so the match ignores case.
-                sSQL = " select a.imfcode,i.Code, a.Acno,a.name from Accounts a ,IMFCodeMaster i  where nvl(a.Status,0) <> " & Enums.EnumClass.AccountStatus.Closed & " and nvl(a.imfcode,0) <> 0 and UPPER(i.code)  = '" & Replace(pIMFCode.ToUpper, "'", "''") & "' and a.imfcode  = i.Id "
+                sSQL = " select a.imfcode,i.Code, a.Acno,a.name from Accounts a ,IMFCodeMaster i  where nvl(a.Status,0) <> " & Enums.EnumClass.AccountStatusEnum.AccountClosed & " and nvl(a.imfcode,0) <> 0 and UPPER(i.code)  = '" & Replace(pIMFCode.ToUpper, "'", "''") & "' and a.imfcode  = i.Id "
             Else
                 ' On SQL Server the comparison is not upper-cased, so case handling follows
                 ' the column collation.
-                sSQL = " select a.imfcode,i.Code, a.Acno,a.name from Accounts a ,IMFCodeMaster i  where IsNull(a.Status,0) <> " & Enums.EnumClass.AccountStatus.Closed & " and isnull(a.imfcode,0) <> 0 and i.code  = '" & Replace(pIMFCode, "'", "''") & "' and a.imfcode  = i.Id "
+                sSQL = " select a.imfcode,i.Code, a.Acno,a.name from Accounts a ,IMFCodeMaster i  where IsNull(a.Status,0) <> " & Enums.EnumClass.AccountStatusEnum.AccountClosed & " and isnull(a.imfcode,0) <> 0 and i.code  = '" & Replace(pIMFCode, "'", "''") & "' and a.imfcode  = i.Id "
             End If
             GetIMFAcWise = OpenDataTable(sSQL, TableName)
         Catch ex As Exception

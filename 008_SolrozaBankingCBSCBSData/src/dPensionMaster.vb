@@ -57,7 +57,7 @@ Public Class dPensionMaster
 
     Public Function GetUnAuthorisedEntryList(ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
         Try
-            Return GetPendingList(EnumClass.eAuthorised.notAuthorised, "Entry", pBranchCode, pSpr)
+            Return GetPendingList(EnumClass.AuthorisedEnum.UnAuthorised, "Entry", pBranchCode, pSpr)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetUnAuthorisedEntryList", gModuleName)
         End Try
@@ -65,7 +65,7 @@ Public Class dPensionMaster
 
     Public Function GetUnAuthorisedCloseList(ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
         Try
-            Return GetPendingList(EnumClass.eAuthorised.closingAuthorisation, "Closing", pBranchCode, pSpr)
+            Return GetPendingList(EnumClass.AuthorisedEnum.closingAuthorisation, "Closing", pBranchCode, pSpr)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetUnAuthorisedCloseList", gModuleName)
         End Try
@@ -73,7 +73,7 @@ Public Class dPensionMaster
 
     Public Function GetUnAuthorisedCorrectionList(ByVal pBranchCode As Integer, Optional ByVal pSpr As Integer = 0) As DataTable
         Try
-            Return GetPendingList(EnumClass.eAuthorised.correction, "Corr", pBranchCode, pSpr)
+            Return GetPendingList(EnumClass.AuthorisedEnum.UNAUTHORISED_MODIFIED, "Corr", pBranchCode, pSpr)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetUnAuthorisedCorrectionList", gModuleName)
         End Try
@@ -115,7 +115,7 @@ Public Class dPensionMaster
     ''' (EntryOpr, CorrOpr or ClosingOpr). A supervisor (pSpr &gt; 0) does not see his own
     ''' records, since he may not pass them.
     ''' </summary>
-    Private Function GetPendingList(ByVal pAuthorised As EnumClass.eAuthorised, ByVal pStep As String, ByVal pBranchCode As Integer, ByVal pSpr As Integer) As DataTable
+    Private Function GetPendingList(ByVal pAuthorised As EnumClass.AuthorisedEnum, ByVal pStep As String, ByVal pBranchCode As Integer, ByVal pSpr As Integer) As DataTable
         Dim sQuery As String = "SELECT p.Auto, p.PPONo, p.Name, p.CreditAcNo, u.AlphaCode AS Opr, p." & pStep & "Node AS Node " & _
                                "FROM PensionMaster p LEFT OUTER JOIN Users u ON p." & pStep & "Opr = u.Code " & _
                                "WHERE p.BranchCode = {0} AND p.Authorised = {1} AND " & GetIsNullForSQL() & "(p." & pStep & "Opr,0) <> {2} ORDER BY p.PPONo"
