@@ -5320,6 +5320,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum VoucherTypesEnum
+        NotSet = 0
+        DebitVoucher = 1
+        CleaingTransferVoucherType = 25
+        InterestGeneration = 32
+        AutoTransferVoucher = 38
+        LooseChequeWithdrawal = 1029
         Loan
         ZeroBatchID
         CashVoucher
@@ -5334,8 +5340,6 @@ Public Class EnumClass
         LoanRepayment
         Loan_Interest_Party
         Penal_Interest
-        AutoTransferVoucher = 38
-        CleaingTransferVoucherType
         PaymentVoucher
         BDAC
         BISP
@@ -5355,7 +5359,6 @@ Public Class EnumClass
         MATURED_DEPOSIT_COLLECTION
         COLLECTION_AGENT_COMMISSION
         PO
-        NotSet
         NEFT
         RTGS
         CASH_INTEREST_CALC_CHARGES_VOUCHER
@@ -5402,7 +5405,6 @@ Public Class EnumClass
         VchrDailyDepCommSecAcnoCr
         ReceiptVoucher
         UncalledTransaction
-        LooseChequeWithdrawal
         InwardClearing
         BankersCheque
         PayOrder
@@ -5866,7 +5868,6 @@ Public Class EnumClass
         LoanRepayConcessionCharges
         LoanRepayRev
         Basic
-        DebitVoucher
         TellerAccountVchr
         Accept_Demand_Draft
         Matured_Result_Sheet
@@ -5911,7 +5912,6 @@ Public Class EnumClass
         ChequeRepayment
         ChradiRepayment
         LoanIssue
-        InterestGeneration
         vchFixedDepositPartWithdrawal
         vchFixedDepositInstalment
         vchFixedDepositInstalmentPartWithdrawal
