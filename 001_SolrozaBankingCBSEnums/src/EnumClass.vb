@@ -4631,8 +4631,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionNatureEnum
+        CashCredit = 1
+        ClearingCredit = 2
         Credit = 3
-        Debit
+        Debit = 4
+        ClearingDebit = 5
+        TransferDebit = 6
         ReceivableCredited
         ReceivableDebited
         CreditEffect
@@ -4645,7 +4649,6 @@ Public Class EnumClass
         Payment
         CashDeposit
         ClearingVoucherEntry
-        TransferDebit
         TransferCredit
         PartTrn
         OutWardSecond
@@ -4666,8 +4669,6 @@ Public Class EnumClass
         DebitWithdraw
         CreditDeposit
         AgentCredit
-        CashCredit
-        ClearingDebit
         ThirdPartyCredit
         TrnNatureTransferCredit
         Both
@@ -4689,7 +4690,6 @@ Public Class EnumClass
         SuspenseCredits
         DrLocalAcs
         CrLocalAcs
-        ClearingCredit
         enClCredit
         enClDebit
         CashSettlement
@@ -4807,8 +4807,11 @@ Public Class EnumClass
 
     Public Enum TransactionTypeEnum
         HO
+        Transfer = 3
+        Utility_Charges = 15
         Contra = 21
-        Transfer
+        LoanEITransfer = 23
+        ttNarration = 26
         LoanCharges
         GL
         CASH
@@ -4848,7 +4851,6 @@ Public Class EnumClass
         GeneralTransaction
         InterBranch
         Other
-        ttNarration
         ttInterestPayment
         CBINT
         JVTFR
@@ -4864,7 +4866,6 @@ Public Class EnumClass
         VAT
         FundsTransfered
         Charges
-        LoanEITransfer
         FreeFurnSupervision
         FDIXO
         BranchTrans
@@ -4890,7 +4891,6 @@ Public Class EnumClass
         Debit_PayableAccount
         Trsf_From_Party_Ac
         Receipt_By_Cash
-        Utility_Charges
         Intrabranch
         Delayed
         LoanCreationByTransferTrn
