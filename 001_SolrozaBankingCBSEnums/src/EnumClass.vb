@@ -263,6 +263,18 @@ Public Class EnumClass
     End Enum
 
     Public Enum AlertType
+        PayNSaveCash = 52
+        SBInterestCredited = 53
+        SBInterestDebited = 54
+        cashDeositAtCashDeposit = 55
+        CashWithdrawalAtATM = 59
+        Salary = 60
+        InterestCode = 61
+        CashBackATPOS = 62
+        cashDeositAtATM = 75
+        InternetTransferToRegisteredBenepaidToInsurance = 78
+        InternetTransferToRegisteredBenepaidToOthers = 79
+        InternetTransferToRegisteredBenepaidToBanks = 80
         LoanOverdue
         LoanMaturity
         PromoScheme
@@ -305,18 +317,6 @@ Public Class EnumClass
         Deposit_Maturity_Date_Due_Alert
         bonaFideRefund
         ChargesDebited
-        PayNSaveCash
-        SBInterestCredited
-        SBInterestDebited
-        cashDeositAtCashDeposit
-        CashWithdrawalAtATM
-        cashDeositAtATM
-        CashBackATPOS
-        Salary
-        InterestCode
-        InternetTransferToRegisteredBenepaidToBanks
-        InternetTransferToRegisteredBenepaidToOthers
-        InternetTransferToRegisteredBenepaidToInsurance
         ACCOUNTOPENED
         ScheduleInstructionnotExecuted
         LetterofCreditexpirydate
@@ -616,6 +616,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum BankNatureEnum
+        Nepal = 12
         BRISAREL
         DortezaCathlolic
         SYSALINBANK
@@ -650,7 +651,6 @@ Public Class EnumClass
         UrbanCooperativeBank
         RegionalRuralBank
         CBC
-        Nepal
         CoopSanchayanPatra
         Exporter
         Goa
@@ -3260,6 +3260,11 @@ Public Class EnumClass
 
 
     Public Enum ModuleTypesEnum
+        Accounts = 101
+        UserExit = 182
+        InterbranchBatchTransfer = 201
+        ATMBox = 1008
+        GeneralTransaction = 1041
         POFC
         BaseGLTrn
         BaseLoanPay
@@ -3308,7 +3313,6 @@ Public Class EnumClass
         CashPayment
         CashWithDraw
         OtherPayment
-        UserExit
         HeadOfficeTransactionEntry
         Utility
         ChequePayment
@@ -3425,7 +3429,6 @@ Public Class EnumClass
         Interest
         INB
         LoanAccounts
-        Accounts
         enmMTLoanPreCloser
         ControlRoom
         LoanSubsidy
@@ -3517,11 +3520,8 @@ Public Class EnumClass
         SBCA
         CACASA
         ManDelMultiAcFromTrial
-        ATMBox
         CashWithdrawalAtPOS
         ChargesRecovery
-        GeneralTransaction
-        InterbranchBatchTransfer
         DepositMobilization
         ATM_Withdrawal
         ATMEJBAnk
