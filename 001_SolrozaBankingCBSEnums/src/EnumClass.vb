@@ -165,10 +165,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum AccountStatusEnum
+        AccountClosed = 9
         Redeemed
         Active
         Frozen
-        AccountClosed
         InOperativeAccount
         InCompleteApplication
         CHEQUE_BOOK_NOT_ISSUED_ALLOWED
@@ -1294,7 +1294,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum BorrowerTypeEnum
-        LoanAccount
+        LoanAccount = 1
     End Enum
 
     Public Enum BranchConst
@@ -1573,10 +1573,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum ChgApplyAmtTypeEnum
-        PrevQtr
-        AvgMonthly
-        AvgQuarter
-        AlwaysWaive
+        PrevQtr = 1
+        AvgMonthly = 5
+        AvgQuarter = 6
+        AlwaysWaive = 7
         OutstandingAmt
         ODAmt
         UTRSAmt
@@ -1600,6 +1600,21 @@ Public Class EnumClass
     End Enum
 
     Public Enum ChgCalBaseTypeEnum
+        Folio = 1
+        Entries = 2
+        Leaves = 3
+        Withdrawals = 4
+        Deposits = 5
+        DaysBelowMinBal = 6
+        MonthsBelowMinBal = 7
+        AverageBalance = 8
+        Limit = 9
+        UnUtilisedLimit = 10
+        CashDeposits = 11
+        CashWithdrawals = 12
+        Transfers = 13
+        TransAmount = 14
+        CashWDTotAmount = 9050
         ChgDefined
         AnyOneOfStat
         AnyStatement
@@ -1635,24 +1650,10 @@ Public Class EnumClass
         DayDebit
         MonthBll
         AvgAmount
-        Limit
         UtilLimit
         DebitOpr
         NoOfWithDrawal
         NoOfDr
-        Folio
-        Entries
-        Leaves
-        Withdrawals
-        Deposits
-        DaysBelowMinBal
-        MonthsBelowMinBal
-        AverageBalance
-        UnUtilisedLimit
-        CashDeposits
-        CashWithdrawals
-        Transfers
-        TransAmount
         FolioEntryLeaves
         ChqLeavesIssued
         DDPOStmpLeavesIssued
@@ -1719,14 +1720,13 @@ Public Class EnumClass
         CashReceiptEntryByVouchNo
         WithdrawalAmount
         LockerCashDeposit
-        CashWDTotAmount
     End Enum
 
     Public Enum ChgCalcBasisEnum
-        None
-        AvgBal
-        MinBal
-        Limit
+        None = 1
+        AvgBal = 2
+        MinBal = 3
+        Limit = 4
         LastFinYearIntPaid
         LastSingleYearInt
         FlatType
@@ -1824,14 +1824,14 @@ Public Class EnumClass
     End Enum
 
     Public Enum ClearingTypesEnum
-        Instrument
-        ACH_Debit
+        NotClearingType = 0
+        Instrument = 1
+        ACH_Debit = 2
+        Back_Value_Clearing = 4
+        Emergency_Clearing_Dr = 5
+        Emergency_Clearing_Or = 6
+        All_ = 99
         ACH_Credit
-        Back_Value_Clearing
-        Emergency_Clearing_Dr
-        Emergency_Clearing_Or
-        All_
-        NotClearingType
         HighValue_Clg
         CTS
         Instruments_Credit
@@ -1991,8 +1991,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum DataUpdateEnum
-        Insert
-        Update
+        Insert = 1
+        Update = 2
         InsertUpdate
         Delete
         AuthoriseRecord
@@ -2076,10 +2076,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum DepositStatusEnum
+        Closed = 9
         Matured
         PreMatured
         Paid
-        Closed
     End Enum
 
     Public Enum DepositTypeEnum
@@ -2434,7 +2434,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnPurchaseAuthorised
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum EnSendToSelfBranch
@@ -2698,8 +2698,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum FiguresIn
-        Thousands
-        Millions
+        Thousands = 1
+        Millions = 2
     End Enum
 
     Public Enum FileControlResultCode
@@ -2853,8 +2853,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum GLTypesEnum
+        Controlling = 1
         ggLiability
-        Controlling
         Recovery
     End Enum
 
@@ -2868,7 +2868,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum HolidayInterestEnum
-        YES
+        YES = 1
     End Enum
 
     Public Enum HolidayTypeEnum
@@ -2968,7 +2968,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum InterestAfterMaturityEnum
-        YES
+        YES = 1
     End Enum
 
     Public Enum InterestApplicableEnum
@@ -2996,9 +2996,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum InterestIndEnum
+        CreditBalance = 1
+        AlternateDrCr = 2
         Recovery
-        CreditBalance
-        AlternateDrCr
     End Enum
 
     Public Enum InterestIndicatorEnums
@@ -3037,7 +3037,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum InterestTransEnum
-        InterestReceivable
+        InterestReceivable = 26
     End Enum
 
     Public Enum IntIndDrEnum
@@ -3097,7 +3097,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum LiberalFlexibleEnum
-        YES
+        YES = 1
     End Enum
 
     Public Enum LienEnum
@@ -3799,9 +3799,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum RemainAmtPayModeEnum
-        CURRENTACCOUNT
-        CASH
-        ACCOUNT
+        CASH = 1
+        ACCOUNT = 2
+        CURRENTACCOUNT = 3
     End Enum
 
     Public Enum RemarksTypeEnum
@@ -4111,9 +4111,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum ReportOption
-        DetailedReport
-        Summary
-        TripleColumn
+        DetailedReport = 1
+        Summary = 2
+        TripleColumn = 3
     End Enum
 
     Public Enum ReportScreen
@@ -4443,8 +4443,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum Statement
-        ProfitLoss
-        BalanceSheet
+        ProfitLoss = 1
+        BalanceSheet = 2
     End Enum
 
     Public Enum Status
@@ -4455,10 +4455,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum StatusEnum
+        Closed = 10
         Initialised
         Rejected
         Authorised
-        Closed
     End Enum
 
     Public Enum StatusTypeEnum
@@ -4612,12 +4612,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum TransactionEnum
+        GLOpening = 3
+        OtherChargesPayable = 15
+        ChargesPayable = 31
+        PLTransfer = 32
         InterestReceivable
-        ChargesPayable
-        PLTransfer
         InterestPayable
-        OtherChargesPayable
-        GLOpening
         InterestPayCreditedForMember
         InterestCreditedForMember
         TDSPayableCreditedEnum
@@ -6033,7 +6033,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum WithdrawalInterestCalcEnum
-        WithInterest
+        WithInterest = 1
     End Enum
 
     Public Enum YesNoEnum
@@ -6274,9 +6274,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum BillKind
-        OwnBranch
-        OtherBranch
-        OtherInstitute
+        OwnBranch = 1
+        OtherBranch = 2
+        OtherInstitute = 3
         AgentBranch
     End Enum
 
@@ -6337,8 +6337,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum BorrorAdv
-        AdvanceAccounts
-        BorrowingAccounts
+        AdvanceAccounts = 1
+        BorrowingAccounts = 2
     End Enum
 
     Public Enum CardRequestStatus
@@ -6774,8 +6774,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum ClearingType
-        None
-        Transfer
+        None = 0
+        Transfer = 3
         ReturnCheque
     End Enum
 
@@ -6788,8 +6788,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum EInwardOutwardInd
-        eInward
-        eOutward
+        eInward = 1
+        eOutward = 2
     End Enum
 
     Public Enum EcsStatus
@@ -6836,8 +6836,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum enmIntApplyOrProv
-        Applied
-        Provision
+        Applied = 1
+        Provision = 2
     End Enum
 
     Public Enum eGuaranteeType
@@ -6869,8 +6869,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum trnalw
-        No
-        Credit
+        No = 0
+        Credit = 2
     End Enum
 
 End Class
