@@ -38,11 +38,7 @@ Public Class MsgMstData
         Try
             cmd = GetDataCommand("SELECT MsgTitle, MsgSubject FROM MsgMst WHERE MsgNo=@MsgNo ORDER BY MsgDate")
             cmd.Parameters.Add(GetDBParameter(cmd, "@MsgNo", System.Data.DbType.Int16, intMessNo))
-            Dim rs As New DataTable(TableName)
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(rs)
-            End Using
+            Dim rs As DataTable = OpenCommandTable(cmd, TableName)
             If rs.Rows.Count = 0 Then Return False
             strMessTitle = rs.Rows(0)("MsgTitle") & ""
             Dim lines As New List(Of String)

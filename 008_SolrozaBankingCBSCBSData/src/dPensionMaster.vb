@@ -138,12 +138,7 @@ Public Class dPensionMaster
                 p.Value = pValues(i)
                 cmd.Parameters.Add(p)
             Next
-            Dim dt As New DataTable(TableName)
-            Using da As Common.DbDataAdapter = Common.DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
+            Return OpenCommandTable(cmd, TableName)
         Finally
             If cmd IsNot Nothing Then cmd.Dispose()
             cnClose()

@@ -20,12 +20,7 @@ Public Class dPhotoSignUploadReq
             If (sQuery & "").Trim <> "" Then Return OpenDataTable(sQuery, TableName)
             cmd = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE Auto=@Auto")
             cmd.Parameters.Add(GetDBParameter(cmd, "@Auto", System.Data.DbType.Int32, Auto))
-            Dim dt As New DataTable(TableName)
-            Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(dt)
-            End Using
-            Return dt
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         Finally

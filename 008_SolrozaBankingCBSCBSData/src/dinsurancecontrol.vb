@@ -20,16 +20,7 @@ Public Class dinsurancecontrol
             If sQuery IsNot Nothing AndAlso sQuery.Trim <> "" Then Return OpenDataTable(sQuery, TableName)
             Dim cmd As DbCommand = GetDataCommand(dbHelper.GetSelectQuery(TableName) & " WHERE InsuranceType=@InsuranceType")
             cmd.Parameters.Add(GetDBParameter(cmd, "@InsuranceType", System.Data.DbType.Int32, intInsuranceType))
-            Dim dt As New DataTable(TableName)
-            Try
-                Using da As DbDataAdapter = DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                    da.SelectCommand = cmd
-                    da.Fill(dt)
-                End Using
-            Finally
-                cnClose()
-            End Try
-            Return dt
+            Return OpenCommandTable(cmd, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName)
         End Try
