@@ -58,7 +58,7 @@ Partial Public Class clsReport4
                                       ByVal iCalculateTax As Short) As ReportDocument
         Dim mReport As New clsCallReport
         Dim cmd As System.Data.Common.DbCommand = Nothing
-        Dim DTReport As New System.Data.DataTable
+        Dim DTReport As System.Data.DataTable
         Try
             blndata = False
             If mReport.GetReport(180, RptFileTypeEnum.rpt, True) = False Then Return Nothing
@@ -83,10 +83,7 @@ Partial Public Class clsReport4
                 p.Value = values(i)
                 cmd.Parameters.Add(p)
             Next
-            Using da As System.Data.Common.DbDataAdapter = System.Data.Common.DbProviderFactories.GetFactory(cmd.Connection).CreateDataAdapter()
-                da.SelectCommand = cmd
-                da.Fill(DTReport)
-            End Using
+            DTReport = OpenCommandTable(cmd, "")
             AddToLog("GetLockerRentRecRegister", cmd.CommandText)
             If DTReport.Rows.Count <= 0 Then Return Nothing
 
