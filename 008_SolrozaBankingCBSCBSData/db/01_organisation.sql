@@ -1,10 +1,12 @@
--- Organisation masters (J02): bank parameters, branches, calendar, cities/states/regions,
--- running numbers, table lists, change history, base currency.
+-- Organisation masters (J02): bank parameters, branches, calendar and holidays, cities, states,
+-- regions, region dates, running numbers, table lists, change history, currency.
 -- Plain SQL Server DDL; columns and types as the data classes (008 d*.vb, DataCommon*.vb) and the
 -- business classes (007 b*.vb) read and write them. Batches are split on lines holding just GO.
+-- A primary key on every table that DataCommon.UpdateDataTable saves (SqlCommandBuilder needs one);
+-- IDENTITY where the code leaves Auto at 0 on insert and lets the server number it.
 
 -- Bank-wide settings: one row, read with SELECT TOP 1 * (dBankParameters.GetRecord) and saved
--- through UpdateDataTable (needs a key; the code names none, BankNature is fixed per bank).
+-- through UpdateDataTable. The code names no key; BankNature is fixed per bank.
 CREATE TABLE BankParameters (
   YearEndDate datetime,
   QuarterEndingDate datetime,
@@ -219,7 +221,7 @@ CREATE TABLE BranchMaster (
   SelfBankClg int,
   SelfBranchClg int,
   MICR int,
-  CrClgChqRetPerc decimal(9,4),4),
+  CrClgChqRetPerc decimal(9,4),
   CrClgChqRetMinAmt money,
   CrClgChqRetMaxAmt money,
   LastRemitTransNo numeric(18,0),
@@ -269,6 +271,245 @@ CREATE TABLE BranchMaster (
   SMSRespAddress varchar(100),
   MICRForDisp varchar(50),
   FPDBId varchar(50),
+  PRIMARY KEY (Code)
+)
+GO
+
+-- Holidays per branch (dCalender: GetRecord by BranchCode/HolidayCode/HolidayDate, GetRecordByHolidayDate).
+CREATE TABLE Calender (
+  BranchCode int NOT NULL,
+  HolidayCode smallint NOT NULL,
+  HolidayDate datetime NOT NULL,
+  HolidayType smallint,
+  PRIMARY KEY (BranchCode, HolidayCode, HolidayDate)
+)
+GO
+-- Holiday kinds (bHoliday; dCalender.CheckAndInsertWeeklyHolidayCode adds code 999).
+CREATE TABLE Holiday (
+  Code smallint NOT NULL,
+  Description varchar(50),
+  Multiple smallint,
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE Cities (
+  Code smallint NOT NULL,
+  Name varchar(100),
+  State smallint,
+  Region smallint,
+  RefDistCode smallint,
+  TeleBankPh1 varchar(50),
+  TeleBankPh2 varchar(50),
+  TeleBankPh3 varchar(50),
+  TeleBankPh4 varchar(50),
+  TeleBankPh5 varchar(50),
+  MobileBankPh1 varchar(50),
+  MobileBankPh2 varchar(50),
+  MobileBankPh3 varchar(50),
+  MobileBankPh4 varchar(50),
+  MobileBankPh5 varchar(50),
+  ChqReqDesgBr int,
+  DDIssuDesgBr int,
+  ClgType1Lotsize smallint,
+  ClgType2Lotsize smallint,
+  ClgType3Lotsize smallint,
+  ClgType4Lotsize smallint,
+  ClgType5Lotsize smallint,
+  ClgType6Lotsize smallint,
+  HOClearingGLAc numeric(18,0),
+  ClearingGLAc numeric(18,0),
+  BrClgGLAcForServBr numeric(18,0),
+  IndBrClgGLAcForServBr numeric(18,0),
+  RBIClgGLAc numeric(18,0),
+  ClearingSuspenseGLAc numeric(18,0),
+  ServiceBrGLAc numeric(18,0),
+  InstrAllowedInClgType1 smallint,
+  InstrAllowedInClgType2 smallint,
+  InstrAllowedInClgType3 smallint,
+  InstrAllowedInClgType4 smallint,
+  InstrAllowedInClgType5 smallint,
+  InstrAllowedInClgType6 smallint,
+  NodalBranchCode int,
+  PostingByServiceBr smallint,
+  CreditByServiceBr smallint,
+  InwardClgByServiceBr smallint,
+  SelfBankCode smallint,
+  PinCode int,
+  StdCode varchar(10),
+  ECSGLAcNo numeric(18,0),
+  ECSSuspenseGLAc numeric(18,0),
+  ECSReturnChgPL numeric(18,0),
+  SkipServiceGLVoucher smallint,
+  NameLocal varchar(100),
+  InwardClgReturnGLAc numeric(18,0),
+  ECSDrRetGLAccount numeric(18,0),
+  HOBranchCode int,
+  MICRFileName varchar(100),
+  MICRRetFileName varchar(100),
+  OutwardClgReturnGLAc numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE States (
+  Code smallint NOT NULL,
+  Name varchar(100),
+  Countrycode int,
+  NameLocal varchar(100),
+  ShortName varchar(10),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE Regions (
+  Code smallint NOT NULL,
+  Name varchar(100),
+  Zone smallint,
+  PRIMARY KEY (Code)
+)
+GO
+-- Regional calendar: DataCommon.GetRegionDateString reads regionDate where englishdate = date.
+CREATE TABLE RegionDateMst (
+  EnglishDate datetime NOT NULL,
+  RegionDate varchar(10),
+  RegionYear varchar(10),
+  PRIMARY KEY (EnglishDate)
+)
+GO
+-- Counters: dRunningNumbers.NextNumber reads the row by upper(trim(Name)), adds one to Value and
+-- saves it through UpdateDataTable.
+CREATE TABLE RunningNumbers (
+  Name varchar(50) NOT NULL,
+  Value numeric(18,0),
+  InitialiseWhen varchar(20),
+  PRIMARY KEY (Name)
+)
+GO
+-- Per-branch counters: DataCommon.GetNextBranchRunningNo / AddNextBranchRunningNo / GetNextBatchNumber.
+CREATE TABLE BranchRunningNumbers (
+  BranchCode int NOT NULL,
+  RunningNoCode varchar(20) NOT NULL,
+  LastRunningNo int,
+  PRIMARY KEY (BranchCode, RunningNoCode)
+)
+GO
+-- Table catalogue as dChangeHistory.GenerateTableFieldsList creates it (code, TableName, type).
+CREATE TABLE tableList (
+  code smallint NOT NULL,
+  TableName varchar(50),
+  type char(1),
+  PRIMARY KEY (code)
+)
+GO
+-- Field catalogue; GenerateTableFieldsList fills it positionally in this column order.
+CREATE TABLE TableAndFieldNames (
+  TableNumber smallint NOT NULL,
+  FieldNumber smallint NOT NULL,
+  FieldName varchar(50),
+  FieldType smallint,
+  FieldDescription varchar(100),
+  TableName varchar(50),
+  TableType smallint,
+  PRIMARY KEY (TableNumber, FieldNumber)
+)
+GO
+-- Correction log: bChangeHistory.AddChanges / InsertUpdateRecord leave Auto to the server.
+CREATE TABLE ChangeHistory (
+  Auto bigint IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  BatchId int,
+  TableCode smallint,
+  FieldCode smallint,
+  OldValue varchar(255),
+  OldDesc varchar(255),
+  NewValue varchar(255),
+  NewDesc varchar(255),
+  Acno numeric(18,0),
+  DepositNumber int,
+  CorrDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Node smallint,
+  EffectiveDate datetime,
+  FirstCode numeric(18,0),
+  SecondCode numeric(18,0),
+  AcProcess smallint,
+  CorrSysDate datetime,
+  NewRec smallint,
+  AuthoNode int,
+  AuthoDate datetime,
+  VerifyBy int,
+  VerifyStatus smallint,
+  VerifyDate datetime,
+  VerifyRemarks varchar(255),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Currencies: dCurrency.GetRecord reads SELECT * where UPPER(code) = UPPER('INR'); the base
+-- currency row has IsBaseCurrency = 1 and BankParameters.BaseCurrency names it.
+CREATE TABLE Currency (
+  InsurancePremiumPaybleGLAcno numeric(18,0),
+  FrankingGLAcno numeric(18,0),
+  MoneyExchangePoolAcNo numeric(18,0),
+  ForexDealPoolAcNo numeric(18,0),
+  TreasuryProfitLossAcNo numeric(18,0),
+  RobberyGLAcNo numeric(18,0),
+  RTGSInAcNo numeric(18,0),
+  NumCode smallint,
+  Name varchar(50),
+  ShortName varchar(10),
+  NotRate decimal(15,6),
+  CableRate decimal(15,6),
+  BuyingRate decimal(15,6),
+  SellingRate decimal(15,6),
+  InterestDays smallint,
+  Operator smallint,
+  Supervisor smallint,
+  EntryDate datetime,
+  AuthoDate datetime,
+  Status smallint,
+  GovtTrnGLAcno numeric(18,0),
+  NostroGLAcno numeric(18,0),
+  IsBaseCurrency smallint,
+  RoundOff decimal(9,4),
+  ForexRoundOff decimal(9,4),
+  IsLive int,
+  IncomeGLAcno numeric(18,0),
+  CommissionPCT decimal(9,4),
+  ApplCableRateDate datetime,
+  ExchangeAcno numeric(18,0),
+  TransferBuyingRate decimal(15,6),
+  TransferSellingRate decimal(15,6),
+  InitPLGLAcno numeric(18,0),
+  PointerCommPLAcno numeric(18,0),
+  RTGSOutAcNo numeric(18,0),
+  AuctionGLAcNo numeric(18,0),
+  TrnPurposeLimit money,
+  ECSDepositGLAc numeric(18,0),
+  MultiplePOIssueGLAcNo numeric(18,0),
+  MultipleDDIssueGLAcNo numeric(18,0),
+  CardGLAcNo numeric(18,0),
+  realizedgainplac numeric(18,0),
+  realizedlossplac numeric(18,0),
+  unrealizedgainplac numeric(18,0),
+  unrealizedlossplac numeric(18,0),
+  AssetLiabilityRevGLAcNo numeric(18,0),
+  AssetLiabilityRevPLAcNo numeric(18,0),
+  IsVarianceApplicable smallint,
+  CashBuyVariancePlus money,
+  CashBuyVarianceMinus money,
+  CashSellVariancePlus money,
+  CashSellVarianceMinus money,
+  TrfBuyVariancePlus money,
+  TrfBuyVarianceMinus money,
+  TrfSellVariancePlus money,
+  TrfSellVarianceMinus money,
+  NonMonetaryNostroGLAc numeric(18,0),
+  DefTDRatePtn int,
+  GLAcNoForRangeTB numeric(18,0),
+  LCTRCutoffAmount money,
+  Code varchar(10) NOT NULL,
+  FracName varchar(50),
+  IndexKey smallint,
   PRIMARY KEY (Code)
 )
 GO
