@@ -1972,7 +1972,6 @@ Public Class EnumClass
         MSACCESS = 5
         ODBC = 6
         OLEDB = 7
-        SQLServer2005 = 8
     End Enum
 
     Public Enum DataIndicatorEnum

@@ -23,7 +23,7 @@ Partial Public Class ClsReport1
         tDt = New DataTable
 
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 tDtOverDue = "#BalBook" & Trim(Str(terminalid))
             Else
                 tDtOverDue = "BalBook" & Trim(Str(terminalid))
@@ -143,7 +143,7 @@ Partial Public Class ClsReport1
                     End If
                     strSql = strSql & " and a.CurrencyCode in (" & StrCurrancySelection & ") "
                 Else
-                    If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         tDtOpenBal = "#OpenBal" & Trim(Str(terminalid))
                     Else
                         tDtOpenBal = "OpenBal" & Trim(Str(terminalid))
@@ -226,7 +226,7 @@ Partial Public Class ClsReport1
                     If mBranchCode <> 9999 Then
                         strSql = strSql & " and am.branchcode = " & mBranchCode
                     End If
-                    If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         ExecuteQuery(strSql, False, 180)
                     Else
                         ExecuteQuery(strSql, True, 180)
@@ -261,12 +261,12 @@ Partial Public Class ClsReport1
                     End If
                     strSql = strSql & " order by acno "
                     AddToLog("GetFDBalanceBook", strSql)
-                    If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         ExecuteQuery(strSql, False, 180)
                     Else
                         ExecuteQuery(strSql, True, 180)
                     End If
-                    If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         strSql = "alter table " & tDtOpenBal & " add  primary key (acno,depositnumber)"
                         ExecuteQuery(strSql, False, 180)
                     Else
@@ -317,7 +317,7 @@ Partial Public Class ClsReport1
 
                 End If
                 AddToLog("GetFDBalanceBook", strSql)
-                If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     dtFDBalance = OpenDataTable(strSql, "", False)
                 Else
                     dtFDBalance = OpenDataTable(strSql, dtFDBalance, "", True)
@@ -410,7 +410,7 @@ Partial Public Class ClsReport1
                             & " order by scheme,acno,depositnumber"
                 End If
                 AddToLog("GetFDBalanceBook", strSql)
-                If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     tDt = OpenDataTable(strSql, "", False)
                 Else
                     tDt = OpenDataTable(strSql, tDt, "", True)
@@ -443,7 +443,7 @@ Partial Public Class ClsReport1
                         strShowSecondDate = ""
                         If showsecondDate = True Then
                             If rptFDBalanceBook.mByteReportType <> 2 Then
-                                If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                     strShowSecondDate = GetRegionDateString(mWorkingDate, True, 1, "", False)
                                 Else
                                     strShowSecondDate = GetRegionDateString(mWorkingDate, True, 1, "", True)

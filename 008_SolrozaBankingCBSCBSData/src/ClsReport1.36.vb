@@ -188,7 +188,7 @@ Partial Public Class ClsReport1
 			' On Access the currency column is not prefixed with the table alias. A selection
 			' other than 1 to 3 leaves the rows unsorted.
 			If mintdataselection = 1 Then
-				If DBType = DataBaseTypeEnum.MSACCESS Then
+				If DBType = DataBaseTypeEnum.SQLSERVER Then
 					strSql = strSql & " order by CurrencyCode ,no"
 				Else
 					strSql = strSql & " order by c.CurrencyCode ,no"

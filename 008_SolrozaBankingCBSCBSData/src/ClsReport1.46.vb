@@ -174,7 +174,7 @@ Partial Public Class ClsReport1
                     Dim varSanctionedLimit As Decimal
                     ' The table name carries TerminalId, so each terminal works on its own overdue
                     ' table.
-                    If DBType = DataBaseTypeEnum.MSAccess Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         varLoanOverdueTableName = "#LoanOverDue" & TerminalId
                     Else
                         varLoanOverdueTableName = "LoanOverDue" & TerminalId
@@ -194,7 +194,7 @@ Partial Public Class ClsReport1
                     ' table end at 0, because the next update only touches matched rows. This
                     ' version also zeroes status 9 accounts; the explicit-range version does not.
                     strSQL = " update loandetails set overdue5 = 0 where acno between " & vstrAcNo & " and " & vendAcNo & " and Acno in(select acno from accounts where basetype = 5) "
-                    If DBType = DataBaseTypeEnum.MSAccess Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         Call ExecuteQuery(strSQL, False, 180)
                     Else
                         Call ExecuteQuery(strSQL, True, 180)
@@ -209,7 +209,7 @@ Partial Public Class ClsReport1
                         ' Join-style UPDATE ... FROM for the other database types.
                         strSQL = "update loandetails set overdue5 = a.LoanOverdue from loandetails l," & varLoanOverdueTableName & " a where  l.acno=a.acno and l.acno between " & vstrAcNo & " and " & vendAcNo
                     End If
-                    If DBType = DataBaseTypeEnum.MSAccess Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         Call ExecuteQuery(strSQL, False, 180)
                     Else
                         Call ExecuteQuery(strSQL, True, 180)
@@ -237,7 +237,7 @@ Partial Public Class ClsReport1
                 Dim varShareholderClass As Integer
                 Dim varIntCalcUpto As Date
                 Dim varSanctionedLimit As Decimal
-                If DBType = DataBaseTypeEnum.MSAccess Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     varLoanOverdueTableName = "#LoanOverDue" & TerminalId
                 Else
                     varLoanOverdueTableName = "LoanOverDue" & TerminalId
@@ -252,7 +252,7 @@ Partial Public Class ClsReport1
                                            varLoanDrIntRate, strMsg, mWorkingDate, TerminalId, True, 0)
                 End If
                 strSQL = " update loandetails set overdue5 = 0 where acno between " & vstrAcNo & " and " & vendAcNo & " and Acno in(select acno from accounts where status <> 9 and basetype = 5) "
-                If DBType = DataBaseTypeEnum.MSAccess Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     Call ExecuteQuery(strSQL, False, 180)
                 Else
                     Call ExecuteQuery(strSQL, True, 180)
@@ -273,7 +273,7 @@ Partial Public Class ClsReport1
         Finally
             ' The table is dropped again here even after a failure. For MS Access the connection
             ' is closed instead.
-            If DBType <> DataBaseTypeEnum.MSAccess Then
+            If DBType <> DataBaseTypeEnum.SQLSERVER Then
                 Call DropTableExist(varLoanOverdueTableName, True)
             Else
                 Call cnClose()

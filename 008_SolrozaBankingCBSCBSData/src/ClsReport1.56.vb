@@ -65,7 +65,7 @@ Partial Public Class ClsReport1
                 End If
             End If
             AddToLog("GetFDBalanceBook", StrQry)
-            If Me.DBType = DataBaseTypeEnum.MSACCESS Then
+            If Me.DBType = DataBaseTypeEnum.SQLSERVER Then
                 dTable = OpenDataTable(StrQry, "", False)
             Else
                 dTable = OpenDataTable(StrQry, dTable, "", True)

@@ -312,7 +312,7 @@ Partial Public Class ClsReport1
                     mTmpCondition = mTmpCondition & " and BRANCHCODE=" & mBranchCode
                 End If
 
-                If Me.DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' The name joins the 12-hour clock time, a random 0–999 and the terminal, so
                     ' that runs at the same moment from different terminals get different tables.
                     ' For example, 14:05:09 with Rnd 0.4237 on terminal 7 gives
@@ -433,7 +433,7 @@ Partial Public Class ClsReport1
         Finally
             ' Finally runs on every exit, including the empty-result return and a thrown error.
             ' This is where the connection is closed or the Oracle work table is dropped.
-            If Me.DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If Me.DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             ElseIf Me.DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 DropTableExist(tmpTableName, True)

@@ -425,7 +425,7 @@ Public Class dTouchScreen
                      " where acno = " & pAcno & " and limitnumber =  (select max(limitnumber) lmtno from limitaccount " & _
                      " where acno =" & pAcno & " and nvl(status,0) <>9) " & _
                      " and nvl(status,0) <>9 order by limitnumber desc"
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 sQuery = "select top  1 isnull(drawingpower,0) as DrawingPower,isnull(amount,0) as Limit, " & _
                      " sanctiondate as LimitSanctionDt, renewaldate as LimitRenewalDt " & _
                      " from limitaccount where acno = " & pAcno & _

@@ -55,7 +55,7 @@ Nextstep:
                 ' Oracle stores unquoted names in upper case, so the name is upper-cased before it
                 ' is compared with TAB.
                 strSQL = " select * from tab where Tname = '" & UCase(Replace(TableName, "'", "''")) & "' and TabType = 'TABLE'"
-            ElseIf DBType = DataBaseTypeEnum.MSAccess Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = " select * from sysobjects where name = '" & Replace(TableName, "'", "''") & "' and xtype = 'U' "
             Else
                 strSQL = ""
@@ -70,7 +70,7 @@ Nextstep:
                 End If
                 ExecuteQuery(strSQL, pCloseConn, 180)
                 ' Added here for checking table drop
-                If DBType = DataBaseTypeEnum.MSAccess And Not TableName.StartsWith("#") Then
+                If DBType = DataBaseTypeEnum.SQLSERVER And Not TableName.StartsWith("#") Then
                     Dim strPath As String = System.Configuration.ConfigurationManager.AppSettings("ErrorLogPath").ToString
                     ' Slashes are trimmed from both ends, so exactly one separator comes before
                     ' the file name.
@@ -128,12 +128,12 @@ Nextstep:
     Public Function CheckTableExists(ByVal pMonthTrnTblName As String) As Boolean
         Try
             Dim strSQL As String = ""
-            If DBType = DataBaseTypeEnum.MSAccess Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "select count(*) from sysobjects where name = '" & Replace(pMonthTrnTblName, "'", "''") & "' And XType='U'"
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 strSQL = "select count(*) from tab where Tname = '" & UCase(Replace(pMonthTrnTblName, "'", "''")) & "' and TabType = 'TABLE'"
             End If
-            ' Only the MSAccess and Oracle types build a query; for any other type the SQL string
+            ' Only the SQLSERVER and Oracle types build a query; for any other type the SQL string
             ' stays empty.
             Dim iCount As Integer = ExecuteScalar(strSQL, True)
             If iCount > 0 Then
@@ -150,7 +150,7 @@ Nextstep:
     Public Function CheckTableExists(ByVal pMonthTrnTblName As String, ByVal CloseTheConnection As Boolean) As Boolean
         Try
             Dim strSQL As String = ""
-            If DBType = DataBaseTypeEnum.MSAccess Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "select count(*) from sysobjects where name = '" & Replace(pMonthTrnTblName, "'", "''") & "' And XType='U'"
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 strSQL = "select count(*) from tab where Tname = '" & UCase(Replace(pMonthTrnTblName, "'", "''")) & "' and TabType = 'TABLE'"
@@ -237,9 +237,9 @@ Nextstep:
         ' This is the fallback for database types not listed below.
         Dim strDateFormat As String = "dd-MMM-yyyy"
         Select Case DBType
-            ' The MSAccess branches query sysobjects, which is the SQL Server catalog. Here the
+            ' SQL Server (its branches query sysobjects, the SQL Server catalog). Here the
             ' month comes first.
-            Case DataBaseTypeEnum.MSAccess
+            Case DataBaseTypeEnum.SQLSERVER
                 If WithQuote = True Then
                     strDateFormat = "'MM/dd/yyyy'"
                 Else
@@ -322,7 +322,7 @@ Nextstep:
         Dim dt As DataTable
         Try
             Dim strSQL As String = ""
-            If DBType = DataBaseTypeEnum.MSAccess Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "select * from sysobjects where name = '" & Replace(strViewName, "'", "''") & "' and xtype='v'"
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 strSQL = " select * from tab where Tname = '" & UCase(Replace(strViewName, "'", "''")) & "' and TabType = 'VIEW'"
@@ -555,7 +555,7 @@ Nextstep:
     Public Function CheckStoredProcedureExists(ByVal pStoredProcName As String) As Boolean
         Try
             Dim strSQL As String
-            If DBType = DataBaseTypeEnum.MSAccess Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = " select Count(*) from sysobjects where name = '" & Replace(pStoredProcName, "'", "''") & "' And XType='P'"
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 strSQL = "select Count(*) from user_objects where object_Type ='PROCEDURE' and  object_name =UPPER('" & Replace(pStoredProcName, "'", "''") & "') "

@@ -408,7 +408,7 @@ Partial Public Class ClsReport1
         Try
             ' The table name carries the terminal id, so each terminal gets its own work table.
             ' The ACCESS type uses a # name.
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Tablename = "#LoanOverDue" & TerminalId
             Else
                 Tablename = "LoanOverDue" & TerminalId
@@ -426,7 +426,7 @@ Partial Public Class ClsReport1
         Finally
             ' The work table is removed even when the calculation or the select fails. For ACCESS
             ' the connection is closed instead of dropping the table.
-            If DBType <> EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType <> EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Call DropTableExist(Tablename, True)
             Else
                 cnClose()

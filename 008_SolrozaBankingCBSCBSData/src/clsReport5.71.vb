@@ -211,7 +211,7 @@ Partial Public Class clsReport5
 
                             ' For Access the INTO clause has to sit between the select list and
                             ' FROM. Oracle instead gets CREATE TABLE ... AS in front of the query.
-                            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 sSQL.Append(" into " & sTmpTable)
                             End If
 
@@ -257,7 +257,7 @@ Partial Public Class clsReport5
 
                             sSQL.Append(mReportOption & " as Reporttype,BalanceSheettype, " & GetIsNullForSQL & "(d.clearbalance,0) as clearbalance, " & GetIsNullForSQL & "(d.column2,0) as column2, " & GetIsNullForSQL & "(d.column3,0) as column3, " & GetIsNullForSQL & "(d.column4,0) as column4, " & GetIsNullForSQL & "(d.column5,0) as column5, d.acno,a.code, a.descr as Group1, a.indexid Aindexid, b.subgroupcode, b.descr as Group2, b.indexid Bindexid, b.scheduleno, c.descr as  group3, c.finalgroupcode, c.indexid Cindexid ")
 
-                            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 sSQL.Append(" into " & sTmpTable)
                             End If
 
@@ -373,7 +373,7 @@ Partial Public Class clsReport5
                             End If
                             sSQL.Append("Select " & mReportOption & " as Reporttype, BalanceSheettype, " & GetIsNullForSQL & "(d.ClosingBalance,0) as ClosingBalance, " & GetIsNullForSQL & "(d.clearbalance,0) as clearbalance, " & GetIsNullForSQL & "(d.auditedbalance,0) as auditedbalance, d.acno,a.code, a.descr as Group1, a.indexid Aindexid, b.subgroupcode, b.descr as Group2, b.indexid Bindexid, b.scheduleno, c.descr as  group3, c.finalgroupcode, c.indexid Cindexid ")
 
-                            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 sSQL.Append(" into " & sTmpTable)
                             End If
 
@@ -406,7 +406,7 @@ Partial Public Class clsReport5
                             End If
                             sSQL.Append("Select " & mReportOption & " as Reporttype,BalanceSheettype, " & GetIsNullForSQL & "(d.ClosingBalance,0) as ClosingBalance, " & GetIsNullForSQL & "(d.clearbalance,0) as clearbalance, " & GetIsNullForSQL & "(d.auditedbalance,0) as auditedbalance, d.acno,a.code, a.descr as Group1, a.indexid Aindexid, b.subgroupcode, b.descr as Group2, b.indexid Bindexid, b.scheduleno, c.descr as  group3, c.finalgroupcode, c.indexid Cindexid ")
 
-                            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 sSQL.Append(" into " & sTmpTable)
                             End If
 
@@ -654,7 +654,7 @@ Partial Public Class clsReport5
                 Case EnumClass.DataBaseTypeEnum.Oracle
                     DropTableExist(sTmpTable, True)
                     DropTableExist(strCurrTable, True)
-                Case EnumClass.DataBaseTypeEnum.MSACCESS
+                Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     cnClose()
             End Select
         End Try

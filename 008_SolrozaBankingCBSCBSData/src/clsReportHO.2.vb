@@ -113,7 +113,7 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
             ' On this path custDocRec must be 1, 2 or 3, because only those values set sqlStr,
             ' which is read back into rsCustMaster further down. The default 0 leaves sqlStr
             ' empty.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 Select Case custDocRec
                     ' The inner join keeps only customers with at least one document row. The rows
                     ' were already restricted to receivedind = 1 through strAcCondn when
@@ -157,7 +157,7 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
 
             ' SELECT ... INTO creates the table and fails if it already exists, so leftover copies
             ' are dropped first.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 DropTableExist("CustomerMasterForCheckList", True)
                 DropTableExist("DocumentReceiveMain", True)
 
@@ -552,7 +552,7 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
             ' condition stops at the first match, so each scalar subquery yields at most one
             ' value. Because cont is cross joined, a city that resolves to no country returns no
             ' rows, and the method then returns Nothing.
-            If DBType <> DataBaseTypeEnum.MSACCESS AndAlso DBType = DataBaseTypeEnum.Oracle Then
+            If DBType <> DataBaseTypeEnum.SQLSERVER AndAlso DBType = DataBaseTypeEnum.Oracle Then
                 ' distinct keeps the left join's cdr columns, so a customer appears once per
                 ' distinct receivedind and receiveddate pair, or once with nulls when it has no
                 ' receipt row. acno is returned empty so the columns line up with the ACCESS
@@ -611,7 +611,7 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
             AddToLog("getCustomerDocumentReceived", strSql)
             ' On ACCESS the filled rsCustMaster is itself the report data, and the earlier
             ' document master table is no longer needed.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 rsDocDetail = rsCustMaster
             Else
                 rsDocDetail = OpenDataTable(strSql, "", True)

@@ -14,7 +14,7 @@ Partial Public Class clsSociety
         Dim mReport As clsCallReport = New clsCallReport
         Dim tblData As DataTable = New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 mStrSql = "select b.CustNo as Custno,cu.Name as sName,0 as AnnualIncome,  0 as PropertyWorth,d.Customernumber as LCustno,   " _
                          & " c.Alphacode,a.acno as SAcno,  d.Name as CustName, loan=(select sum(Amount) from limitAccount where  " _
                          & "acno=d.acno and " & GetIsNullForSQL() & "(status,0)<>9),  d.closingdate  from suretyMaster b,SuretyAccount a,AccountType c,Accounts d   " _

@@ -73,7 +73,7 @@ Partial Public Class clsSociety
                 ' Oracle. On SQL Server, with the default null-concatenation setting, a null
                 ' AreaName, City or pin makes the whole Address null. Oracle's || treats a null as
                 ' empty text.
-                If DBType = DataBaseTypeEnum.SqlServer2005 Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     strSql_insurance = strSql_insurance & " a.AsOnDateValue,a.CompanyName, a.AreaName + ' ' + a.City + ' ' + a.pin as Address , '' as Phone, c.name as HolderName, "
                 ElseIf DBType = DataBaseTypeEnum.Oracle Then
                     strSql_insurance = strSql_insurance & " a.AsOnDateValue,a.CompanyName, a.AreaName || ' ' || a.City || ' ' || a.pin as Address , '' as Phone, c.name as HolderName, "
@@ -381,7 +381,7 @@ Partial Public Class clsSociety
                                    " a.PolicyNumber as policyno,a.policyAmount,a.Installment as premiumAmount," & _
                                    " a.Frequency as PremiumFrequency, a.PolicyDate as insureddate," & _
                                    " a.MaturityDate as renewdate,a.SecurityValue as marketValue, "
-                If DBType = DataBaseTypeEnum.SqlServer2005 Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     strSql_insurance = strSql_insurance & " a.CompanyName, " & _
                                    " a.AreaName + ' ' + a.City + ' ' + a.pin as Address ,'' as Phone, c.Name as HolderName, '' as AgentName, "
                 ElseIf DBType = DataBaseTypeEnum.Oracle Then
@@ -442,7 +442,7 @@ Partial Public Class clsSociety
                                    " l.supervisor,a.SecurityValue as TotalValue,  a.PolicyNumber as policyno," & _
                                    "a.policyAmount,  a.Installment as premiumAmount,a.Frequency as PremiumFrequency," & _
                                    " a.PolicyDate as insureddate, a.MaturityDate as "
-                If DBType = DataBaseTypeEnum.SqlServer2005 Then
+                If DBType = DataBaseTypeEnum.SQLSERVER Then
                     strSql_insurance = strSql_insurance & " renewdate,a.SecurityValue as marketValue,a.CompanyName, " & _
                                        " a.AreaName + '' + a.City + ' ' + A.Pin as Address , '' "
                 ElseIf DBType = DataBaseTypeEnum.Oracle Then

@@ -24,7 +24,7 @@ Partial Public Class clsSociety
             ' groups accounts under LOANTYPEHEADER through ACTYPEMAP. Each format has a SQL Server
             ' text and an Oracle text, and the two must be changed together.
             If mFormat = 2 Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' This has the same columns and rules as the Oracle text below. It uses T-SQL
                     ' forms (convert, top 1, alias = expression) and GetIsNullForSQL in place of
                     ' NVL.
@@ -151,7 +151,7 @@ Partial Public Class clsSociety
                     mSQLStr = mSQLStr & " order by am.actype,am.acno "
                 End If
             Else
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' The rules match the Oracle text below, written with T-SQL forms and
                     ' GetIsNullForSQL. Only the join to loan type headers and the selected columns
                     ' differ from format 2.

@@ -64,7 +64,7 @@ Partial Public Class dALM
 					Else
 						varSqlStmt = " select isnull(sum(a.closingbalance),0) from ACCOUNTMASTER C,BALANCES A WHERE A.ACNO =C.ACNO AND " & GetAcNoString & " and A.trndate ='" & CDate(varALMRepDate).ToString(SQLDATEFORMAT(False)) & "' and a.branchcode =9999 "
 					End If
-				ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+				ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 					If CDate(varALMRepDate) = CDate(varRepDate) Then
 						varSqlStmt = "select isnull(sum(c.closingbalance),0) from balances C WHERE " & GetAcNoString & " and C.trndate ='" & CDate(varALMRepDate).ToString(SQLDATEFORMAT(False)) & "' and c.branchcode =9999 "
 					Else

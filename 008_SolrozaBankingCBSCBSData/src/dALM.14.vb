@@ -124,7 +124,7 @@ Partial Public Class dALM
                     & " and c.TRNdate ='" & CDate(varALMRepDate).ToString(SQLDATEFORMAT(False)) & "' and c.branchcode =9999 " _
                     & " and a.overduedate is not null" _
                     & " group by a.overduedate "
-                ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     varSQL = " select isnull(sum(" & varmatamount & "),0) as depamt" _
                     & " ,a.maturitydate as depdate, " _
                     & " datediff(dd,'" & CDate(varRepDate).ToString(SQLDATEFORMAT(False)) & "',a.maturitydate)" _

@@ -81,7 +81,7 @@ Partial Public Class dALM
                     " from obc a,billscontrol b,balances c " & _
                     " Where b.purchaseglac = c.acno  and a.type=b.code and a.isreceived =0 and a.isrealised = 0 and a.ispurchased <> 0 and a.isdiscounted <> 0 " & _
                     " and c.trndate = '" & CDate(varALMRepDate).ToString(SQLDATEFORMAT(False)) & "' " & acnostr & " order by duedate "
-                ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+                ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strSQL = " select b.callingcode as charcode,a.type,a.occno as o_number,a.year, a.occamount as amount, a.purchaseamount as purdiscamt, " & _
                     " a.purchasedate+a.days as duedate,a.rate as interestrate " & _
                     " from balances c,billscontrol b, occ a  Where b.purchaseglac = c.acno " & _

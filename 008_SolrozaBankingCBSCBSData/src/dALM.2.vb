@@ -180,7 +180,7 @@ Partial Public Class dALM
                                     " and " & ColCondition(intSum) & " and scheme = " & rw("Scheme") & _
                                     " group by a.scheme, c.AccountName "
                             End If
-                        ElseIf DBType = DataBaseTypeEnum.MSACCESS Then
+                        ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                             If intODue = 0 Then
                                 strsql1 = " select isnull(sum(" & strDepAmt & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                     " c.AccountName from DepositMaster a,accounts b, accounttype c " & _

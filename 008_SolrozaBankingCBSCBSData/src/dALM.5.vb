@@ -251,7 +251,7 @@ Partial Public Class dALM
                                             " group by a.scheme, c.AccountName "
                                     End If
                                 End If
-                            ElseIf DBType = EnumClass.DataBaseTypeEnum.MySQL Then
+                            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                                 If intODue = 0 Then     ' Over Due
                                     strSql = " select isnull(sum(" & strMatAmt & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                         " c.AccountName from DepositMaster a,accounts b, accounttype c " & _

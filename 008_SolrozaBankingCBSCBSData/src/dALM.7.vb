@@ -390,7 +390,7 @@ Partial Public Class dALM
 
                                 End If
                             End If
-                        ElseIf DBType = DataBaseTypeEnum.MSACCESS Then
+                        ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                             If intIndividual = 1 Then
 
                                 If intODue = 0 Then

@@ -100,7 +100,7 @@ Partial Public Class dALM
                     strSQL = strSQL & " and a.branchcode =" & BranchCodeLiteral(mBranchCode)
                 End If
                 strSQL = strSQL & " order by a.type,o_Number"
-            ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSQL = " select b.callingcode as charcode," & _
                        "a.type,a.occno as o_number,a.year,occamount as amount, " & _
                        " a.purchaseamount as purdiscamt,a.purchasedate+a.days as duedate, " & _

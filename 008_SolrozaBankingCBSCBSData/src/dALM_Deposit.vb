@@ -60,7 +60,7 @@ Partial Public Class dALM
                     strsql = " select  " & detSumm & " detSumm," & intDepClub & " intDepClub, c.branchcode,c.actype actypecode,b.alphacode as actype, a.acno as AtyAcn,  a.acno as Acno, a.depositnumber as DepNo, sum(a.DepositAmount) as DepAmt,  sum(a.InterestAmount) as IntAmt, sum(a.InterestPaid) as IntPaid,  sum(a.CummulativeTax) as Tds, sum(a.PartWithdrawal) as PartWith,  sum(a.MaturityAmount) as MatAmt,  (sum(isnull(DepositAmount,0)) + sum(isnull(InterestAmount,0)))" &
                  " -  (sum(isnull(InterestPaid,0)) + sum(isnull(PartWithdrawal,0)) + sum(isnull(CummulativeTax,0))) as Balance,  c.customernumber as Custno, c.Name, 'C' as ClubOn,a.depositdate,a.maturitydate,a.installmentamount,d.resaddress1,d.resaddress2,d.resaddress3,d.rescity,d.respin,d.resphone1,d.cellphone  from depositmaster a, accounttype b, accounts c,customer d  Where a.Scheme = b.Code And a.Acno = c.Acno  and c.currencycode = b.currencycode and c.customernumber = d.code   and IsNull(c.status,0) <>9 and IsNull(a.status,0) <>9 " & sCondition & " group by  c.branchcode,c.actype,b.alphacode,a.acno,a.depositnumber,c.customernumber,c.name,a.depositdate,a.maturitydate,a.installmentamount,d.resaddress1,d.resaddress2,d.resaddress3,d.rescity,d.respin,d.resphone1,d.cellphone order by c.customernumber"
                 End If
-            ElseIf DBType = DataBaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
                 If intDepClub = 0 Then
                     ' The Sybase queries return fewer columns than the others. There is no
                     ' detSumm, branch, account type code, dates or installment amount.

@@ -159,7 +159,7 @@ Public Class dBalCheck
             End If
 
             ' drop table #dumytable should drop
-            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' On Oracle, dumytable is a permanent table and is not dropped at the end of
                 ' this method. A copy left by an earlier run must be removed here, or the
                 ' create below fails. Tab lists the schema's tables with names in upper case,
@@ -176,7 +176,7 @@ Public Class dBalCheck
 
             ' On SQL Server, #dumytable is a session temporary table. Every later statement
             ' that reads it must run on the same connection that created it.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = " select acno, branchcode, isnull(status, 0) status into #dumytable from accounts where basetype > 1 and basetype < 6 "
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = " create table dumytable as select acno, branchcode, nvl(status, 0) status  from accounts where basetype > 1 and basetype < 6 "
@@ -184,7 +184,7 @@ Public Class dBalCheck
 
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' With this primary key, each later insert must add only acnos not already
                 ' present, which is why every one of them carries a "not in" guard. A
                 ' duplicate acno in the seed rows from accounts would make this statement
@@ -195,7 +195,7 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Sources are added in this order: accountmaster, the day's accounts snapshot,
                 ' the master snapshot, then accounts touched by the day's transactions. Status
                 ' is taken only from the account tables; rows from the other sources get 0.
@@ -228,7 +228,7 @@ Public Class dBalCheck
             ' Else branch. The & "" turns a missing setting into an empty string so ToUpper
             ' does not fail on Nothing.
             If getBankNature() = 15 OrElse (ConfigurationManager.AppSettings("ACCUMSTAFFIINT") & "").ToUpper = "1" Then
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' There is no column list, so the select order must match balcheck's
                     ' columns: acno, trndate, depositnumber, status, particulars, branchcode,
                     ' op, cr, dr, bl, ms, df. A select alias cannot be used in WHERE, so the
@@ -260,7 +260,7 @@ Public Class dBalCheck
                                " order by a.acno "
                 End If
             Else
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, isnull(a.status, 0) status, space(100) particulars, isnull(a.branchcode, 0) branchcode, " & _
                                " op = isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0), " & _
                                " cr = isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0), " & _
@@ -320,7 +320,7 @@ Public Class dBalCheck
             StBrkup = " o where o.acno = a.acno "
 
             'dropping  table should drop
-            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType <> Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     ' This drops a leftover Oracle dumytable, for the same reason as in the
                     ' account-master check.
@@ -333,7 +333,7 @@ Public Class dBalCheck
                 End If
             End If
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The GL/PL key set is seeded from basetype 1 accounts. The acno primary key
                 ' and the "not in" guards below follow the same rules as the account-master
                 ' check.
@@ -344,14 +344,14 @@ Public Class dBalCheck
 
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = "alter table #dumytable add constraint pk_dumytable primary key clustered (acno)"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "alter table dumytable add constraint pk_dumytable primary key (acno)"
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Sources are added in this order: glpl, the day's accounts snapshot, the glpl
                 ' snapshot, then accounts touched by the day's transactions.
                 strQuery = "insert into #dumytable select acno, branchcode, 0 status from glpl where acno not in (select acno from #dumytable) "
@@ -379,7 +379,7 @@ Public Class dBalCheck
             ' or their results are lost.
             strQuery = " delete balcheck where trndate = '" & GetDateStringForSQL(WorkingDate, False) & "'"
             ExecuteQuery(strQuery, False, 360)
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = " insert into balcheck select distinct a.acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, 0 as depositnumber, isnull(a.status, 0) status, space(100) particulars, isnull(a.branchcode, 0) branchcode, " & _
                            " op = isnull((select o.openingbalance from " & strAcTableName & StBrkup & "), 0), " & _
                            " cr = isnull((select sum(d.amount) from dailytransactions d " & StCrCondition & "), 0), " & _
@@ -430,7 +430,7 @@ Public Class dBalCheck
             strAcTableName = "accounts" & WorkingDate.ToString("yyyyMMdd")
             strDepTableName = "Deposit" & WorkingDate.ToString("yyyyMMdd")
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strCRDeposit = "#dumybalcheck"
                 ' The nulls in depositnumber are turned into 0 so that the primary key on
                 ' (acno, depositnumber) can be added. The zero casts fix the amount columns'
@@ -442,7 +442,7 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = "alter table " & strCRDeposit & " add constraint pk_" & strCRDeposit & " primary key clustered (acno,depositnumber)"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "alter table " & strCRDeposit & " add constraint pk_" & strCRDeposit & " primary key (acno,depositnumber)"
@@ -472,7 +472,7 @@ Public Class dBalCheck
             strQuery = "Update " & strCRDeposit & " set openingbalance = 0, totalcredit = 0, totaldebit = 0, calculatebalance = 0, closingbalance = 0, differance = 0"
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Status 9 gives an opening of 0. For example, deposit 10000 - partwithdrawal
                 ' 2000 + interest 500 - due 0 - interestpaid 300 + pwpaid 0 - tax 50 + pwtax 0
                 ' + excess 0 = 8150.
@@ -487,7 +487,7 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' isnull inside the subquery gives 0 to pairs with no qualifying transaction.
                 ' Transaction types 1 to 26 count here, one more than in the account checks.
                 strQuery = "update " & strCRDeposit & " set totalcredit = (select isnull(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 0 and d.crdr < 4 and d.type > 0 and d.type < 27 and d.authorised = 1) from " & strCRDeposit & " b"
@@ -499,7 +499,7 @@ Public Class dBalCheck
             End If
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = "update " & strCRDeposit & " set totaldebit = (select isnull(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 3 and d.crdr < 7 and d.type > 0 and d.type < 27 and d.authorised = 1) from " & strCRDeposit & " b"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 strQuery = "update " & strCRDeposit & " b set totaldebit = (select nvl(sum(d.amount),0) from dailytransactions d Where b.AcNo = d.AcNo And b.DepositNumber = d.DepositNumber and d.status = 0 and d.crdr > 3 and d.crdr < 7 and d.type > 0 and d.type < 27 and d.authorised = 1) "
@@ -511,7 +511,7 @@ Public Class dBalCheck
             strQuery = "update " & strCRDeposit & " set calculatebalance = openingbalance + totalcredit - totaldebit"
             ExecuteQuery(strQuery, False, 360)
 
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Closing uses the same formula on depositmaster. Pairs missing from
                 ' depositmaster keep a closing of 0, so any non-zero calculated balance shows
                 ' up as a difference.
@@ -528,7 +528,7 @@ Public Class dBalCheck
 
             ' The column order must match balcheck, as in the other checks. Rows are appended
             ' without deleting earlier rows for the date.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strQuery = " insert into balcheck select distinct acno, '" & GetDateStringForSQL(WorkingDate, False) & "' trndate, " & _
                         " depositnumber, status, space(100) particulars, branchcode, " & _
                         " OpeningBalance , totalcredit, totaldebit, calculatebalance, closingbalance, differance  from " & strCRDeposit & _
@@ -938,7 +938,7 @@ Public Class dBalCheck
                             " and m.type < 26 and m.BranchCode=" & pBranchCode & " and m.AcType=" & pActype & " and m.CrDr>3  and m.acno=t.acno And m.DepositNumber = t.depositnumber) "
                     Call ExecuteQuery(sQuery, False, 180)
                 End If
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer2005 Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' SQL Server updates through a join, so rows with no source row are left
                 ' untouched, as null.
                 If pBaseType = 1 Then

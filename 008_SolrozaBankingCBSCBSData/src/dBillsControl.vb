@@ -56,7 +56,7 @@ Public Class dBillsControl
         Try
             If dt.Rows.Count <> 0 Then
                 Select Case dbType
-                    Case EnumClass.DataBaseTypeEnum.MSACCESS
+                    Case EnumClass.DataBaseTypeEnum.SQLSERVER
                         dt.Rows(0)("code") = GetNextAutoNo(TableName, "code")
                     Case EnumClass.DataBaseTypeEnum.Oracle
                         If dbType = EnumClass.DataBaseTypeEnum.Oracle Then

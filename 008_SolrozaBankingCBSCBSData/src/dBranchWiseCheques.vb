@@ -61,7 +61,7 @@ Public Class dBranchWiseCheques
                    " where br.citycode=" & intCityCode & " and b.entrybranchcode=" & lgServiceBr & " and b.clgtype=" & intClgTp & " and b.clgdate='" & GetDateStringForSQL(vrClgDate, False) & "' and (" & GetIsNullForSQL() & "(b.status,0)=0 or b.sendtobranch=0)" & " and br.code<>9999 and b.recdbybranch=0" & _
                    " order by br.code"
             Else
-                If DBType = DatabaseTypeEnum.MSACCESS Then
+                If DBType = DatabaseTypeEnum.SQLSERVER Then
 
                     strQuery = "select b.auto,br.code,br.name,b.noofcheques,b.amount" & _
                       " from branchmaster br left outer join branchwisecheques b on br.code=b.branchcode" & _
@@ -91,7 +91,7 @@ Public Class dBranchWiseCheques
                 If DBType = DatabaseTypeEnum.Oracle Then
                     strQuery = "select br.branchcode,b.name,br.noofcheques,br.amount from branchwisecheques br,branchmaster b" & _
                           " where b.code=br.branchcode and b.citycode=" & intCityCode & " and br.clgtype=" & intClgTp & " and br.clgdate='" & GetDateStringForSQL(vrClgDate, False) & "' order by br.branchcode"
-                ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+                ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                     strQuery = "select br.branchcode,b.name,br.noofcheques,br.amount from branchwisecheques br,branchmaster b" & _
                            " where b.code=br.branchcode and b.citycode=" & intCityCode & " and br.clgtype=" & intClgTp & " and br.clgdate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' order by br.branchcode"
                 End If
@@ -112,7 +112,7 @@ Public Class dBranchWiseCheques
             If DBType = DatabaseTypeEnum.Oracle Then
                 strQuery = "delete from branchwisecheques where citycode=" & intCity & " and clgtype=" & intClgTp & " and clgdate='" & GetDateStringForSQL(vrClgDate, False) & "' and EntryBranchCode=" & lgServiceBr & " and " & GetIsNullForSQL() & "(status,0)=0"
 
-            ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                 strQuery = "delete from branchwisecheques where citycode=" & intCity & " and clgtype=" & intClgTp & " and clgdate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' and EntryBranchCode=" & lgServiceBr & " and " & GetIsNullForSQL() & "(status,0)=0"
 
             End If
@@ -130,7 +130,7 @@ Public Class dBranchWiseCheques
                 ' These are batches dispatched to the branch (SendToBranch 1, Status 1) and not
                 ' yet received, which makes them the candidates for marking as received.
                 strQuery = dbHelper.GetSelectQuery(TableName) & " WHERE BranchCode=" & lgBranchId & " AND CityCode=" & intCityCd & " AND ClgType=" & intClgTp & " AND ClgDate='" & GetDateStringForSQL(vrClgDate, False) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=0"
-            ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                 strQuery = dbHelper.GetSelectQuery(TableName) & " WHERE BranchCode=" & lgBranchId & " AND CityCode=" & intCityCd & " AND ClgType=" & intClgTp & " AND ClgDate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=0"
 
             End If
@@ -148,7 +148,7 @@ Public Class dBranchWiseCheques
                 ' with its cheque count and amount. Rows are matched on the entry branch, not on
                 ' BranchCode.
                 strQuery = "select SUM(NoofCheques) as NoofCheques,SUM(Amount) as  Amount,ClgAuto,GeneratedFileName,FileWithFiller,FileWithHdrFtr from BranchWiseCheques " & " WHERE  EntryBranchCode=" & lgBranchId & " AND ClgType=" & intClgTp & " AND ClgDate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=0 group by ClgAuto,GeneratedFileName,FileWithFiller,FileWithHdrFtr"
-            ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                 strQuery = "select SUM(NoofCheques) as NoofCheques,SUM(Amount) as  Amount,ClgAuto,GeneratedFileName,FileWithFiller,FileWithHdrFtr from BranchWiseCheques " & " WHERE  EntryBranchCode=" & lgBranchId & " AND ClgType=" & intClgTp & " AND ClgDate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=0 group by ClgAuto,GeneratedFileName,FileWithFiller,FileWithHdrFtr"
 
             End If
@@ -178,7 +178,7 @@ Public Class dBranchWiseCheques
                     ' Status and SendToBranch are both set to 1 here, which is what the
                     ' mark-received queries later filter on.
                     strQuery = "Update BranchWiseCheques Set SendToBranch=1,Status=1,SendOpr=" & pSendOpr & " ,GeneratedFileName='" & Replace(arrFileNm(i), "'", "''") & "' Where EntryBranchCode=" & pServiceBr & " And CityCode=" & Val(arrCity(i)) & " And ClgDate='" & GetDateStringForSQL(pClgDate, False) & "' And ClgType=" & pClgType & " And BranchCode = " & Val(arrBrh(i))
-                ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+                ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                     strQuery = "Update BranchWiseCheques Set SendToBranch=1,Status=1,SendOpr=" & pSendOpr & " ,GeneratedFileName='" & Replace(arrFileNm(i), "'", "''") & "' Where EntryBranchCode=" & pServiceBr & " And CityCode=" & Val(arrCity(i)) & " And ClgDate='" & pClgDate.ToString(SQLDATEFORMAT(False)) & "' And ClgType=" & pClgType & " And BranchCode = " & Val(arrBrh(i))
                 End If
                 ExecuteQuery(strQuery, True, 180)
@@ -204,7 +204,7 @@ Public Class dBranchWiseCheques
                 ' This is the same filter as the mark-received query, but with RecdByBranch 1, so
                 ' it returns only batches the branch has already received.
                 strQuery = dbHelper.GetSelectQuery(TableName) & " WHERE BranchCode=" & lgBranchId & " AND CityCode=" & intCityCd & " AND ClgType=" & intClgTp & " AND ClgDate='" & GetDateStringForSQL(vrClgDate, False) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=1"
-            ElseIf DBType = DatabaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DatabaseTypeEnum.SQLSERVER Then
                 strQuery = dbHelper.GetSelectQuery(TableName) & " WHERE BranchCode=" & lgBranchId & " AND CityCode=" & intCityCd & " AND ClgType=" & intClgTp & " AND ClgDate='" & vrClgDate.ToString(SQLDATEFORMAT(False)) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=1"
             End If
             Return OpenDataTable(strQuery, TableName, True)

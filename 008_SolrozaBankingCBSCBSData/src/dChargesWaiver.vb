@@ -52,7 +52,7 @@ Public Class dChargesWaiver
     Public Function GetRecordByAcno_ChgType_Date(ByVal dblAcNo As Double, ByVal vTrnDate As Date, ByVal iChgType As ChargesEnum) As DataTable
         Try
             Dim strQry As String
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' A null status counts as 0 and is matched the same as 0.
                 strQry = GetSelectQuery("chargeswaiver") + " where acno=" & dblAcNo & " and trndate='" & vTrnDate.ToString(SQLDATEFORMAT(False)) & "' and chargestype=" & iChgType & " and " & GetIsNullForSQL() & "(status,0)=0"
             Else

@@ -104,7 +104,7 @@ Partial Public Class dClearingTransactions
                     rs.Rows(i)("VoucherNumber") = dblVoucherNo
                     ' MS Access computes the next Auto with a query; other databases use the
                     ' stored-procedure path.
-                    If DBType = DataBaseTypeEnum.MSAccess Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         dblAutoNo = GetNextClgAuto(BCode, Dt)
                     Else
                         dblAutoNo = GetNextClgAutoBySP(BCode, Dt)

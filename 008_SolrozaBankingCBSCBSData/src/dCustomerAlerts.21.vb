@@ -34,7 +34,7 @@ Partial Public Class dCustomerAlerts
                 Exit Sub
             End If
 
-            If Me.DBType = DataBaseTypeEnum.MSACCESS Then
+            If Me.DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' The timestamp to hundredths plus node and operator makes the name unique per
                 ' run. Parallel runs on other nodes or by other operators get separate tables.
                 TempTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -185,7 +185,7 @@ Partial Public Class dCustomerAlerts
         Finally
             ' The Access branch closes the connection and does not drop the table. Other database
             ' types drop it by name.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 DropTableExist(TempTableName, True)

@@ -23,7 +23,7 @@ Public Sub GenerateDocumentExpiryAlerts(ByVal pNode As Integer, ByVal pOpr As In
             ' runs.
             objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.LimitDocumentExpiry, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' The name carries the time, node and operator so that concurrent runs do not
                 ' share a table.
                 tmpTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -152,7 +152,7 @@ NextRecord:
         Finally
             ' Finally also runs after the early Exit Sub calls. On Access the connection is
             ' closed; otherwise the temporary table is dropped.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 DropTableExist(tmpTableName, True)
@@ -195,7 +195,7 @@ NextRecord:
             ' runs.
             objDataTableAcTypeAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.SecurityStockExpiry, "AcTypeAlertParameters", True)
             If objDataTableAcTypeAlertParameters.Rows.Count = 0 Then Exit Sub
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 tmpTableName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             Else
                 tmpTableName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -295,7 +295,7 @@ NextRecord:
             End If
         Catch obex As Exception
         Finally
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 DropTableExist(tmpTableName, True)

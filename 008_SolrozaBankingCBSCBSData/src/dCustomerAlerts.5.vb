@@ -25,7 +25,7 @@ Partial Public Class dCustomerAlerts
             If dtAlertParameters.Rows.Count = 0 Then Exit Sub
             ' The name adds the time to hundredths of a second, the node and the operator, so runs
             ' from different nodes or operators do not share a work table.
-            If DBType = DataBaseTypeEnum.MSACCESS Then tblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr Else tblName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
+            If DBType = DataBaseTypeEnum.SQLSERVER Then tblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr Else tblName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             CreateTemporaryTable(tblName, AlertType.LimitExpiry)
             sSelectQuery.Append("SELECT a.CustomerNumber, A.Acno, L.RenewalDate, L.LimitNumber, A.CurrencyCode, ")
             If DBType = DataBaseTypeEnum.Oracle Then
@@ -127,7 +127,7 @@ Skip:
         Finally
             ' Finally runs even on the early Exit Sub lines. Access closes the connection, and the
             ' other databases drop the work table by name.
-            If DBType = DataBaseTypeEnum.MSACCESS Then cnClose() Else DropTableExist(tblName, True)
+            If DBType = DataBaseTypeEnum.SQLSERVER Then cnClose() Else DropTableExist(tblName, True)
             If Not dtCustomer Is Nothing Then dtCustomer.Rows.Clear() : dtCustomer.Clear() : dtCustomer.Dispose() : dtCustomer = Nothing
             If Not dtTmp Is Nothing Then dtTmp.Rows.Clear() : dtTmp.Clear() : dtTmp.Dispose() : dtTmp = Nothing
             dtAlerts = Nothing : dr = Nothing
@@ -146,7 +146,7 @@ Skip:
         Try
             dtAlertParameters = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.RDInstallmentDue, "AcTypeAlertParameters", True)
             If dtAlertParameters.Rows.Count = 0 Then Exit Sub
-            If DBType = DataBaseTypeEnum.MSACCESS Then tblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr Else tblName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
+            If DBType = DataBaseTypeEnum.SQLSERVER Then tblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr Else tblName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             CreateTemporaryTable(tblName, AlertType.RDInstallmentDue)
             sSelectQuery.Append("SELECT a.CustomerNumber, A.Acno, d.DepositNumber, d.InstallmentDueDate, d.InstallmentAmount, A.CurrencyCode, ")
             If DBType = DataBaseTypeEnum.Oracle Then
@@ -225,7 +225,7 @@ Skip:
             End If
         Catch ex As Exception
         Finally
-            If DBType = DataBaseTypeEnum.MSACCESS Then cnClose() Else DropTableExist(tblName, True)
+            If DBType = DataBaseTypeEnum.SQLSERVER Then cnClose() Else DropTableExist(tblName, True)
             If Not dtCustomer Is Nothing Then dtCustomer.Rows.Clear() : dtCustomer.Clear() : dtCustomer.Dispose() : dtCustomer = Nothing
             If Not dtTmp Is Nothing Then dtTmp.Rows.Clear() : dtTmp.Clear() : dtTmp.Dispose() : dtTmp = Nothing
             dtAlerts = Nothing : dr = Nothing

@@ -49,7 +49,7 @@ Partial Public Class dCustomerAlerts
             dtAcTypeParam = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.Loan_Due_Instalment_Alert, "AcTypeAlertParameters", True)
 
             If dtAcTypeParam.Rows.Count = 0 Then Exit Sub
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The name carries the time to hundredths of a second plus node and operator, so
                 ' overlapping runs get separate tables.
                 tmpTblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -190,7 +190,7 @@ Partial Public Class dCustomerAlerts
 
             ' This runs on the early Exit Sub paths too. Access closes the connection; other
             ' databases drop the work table by name.
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 DropTableExist(tmpTblName, True)
@@ -232,7 +232,7 @@ Partial Public Class dCustomerAlerts
             dtAcTypeParam = OpenDataTable("Select * from AcTypeAlertParameters where AlertCode=" & AlertType.Deposit_Maturity_Date_Due_Alert, "AcTypeAlertParameters", True)
 
             If dtAcTypeParam.Rows.Count = 0 Then Exit Sub
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 tmpTblName = "#tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
             Else
                 tmpTblName = "tmpAP" & Now.ToString("ddMMyyHHmmssff") & pNode & pOpr
@@ -362,7 +362,7 @@ Partial Public Class dCustomerAlerts
         Catch ex As Exception
         Finally
             ' This runs on the early exits too, to close the connection or drop the work table.
-            If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 DropTableExist(tmpTblName, True)

@@ -123,7 +123,7 @@ Public Class dCustomerCardMaster : Inherits DataCommon
             ' Both dialects return the same columns. cardnature 1 shows as Credit and anything
             ' else as Debit. banktype 1 shows as Own Bank and anything else as Other Bank. The
             ' inner join on Users leaves out cards whose operator is not in Users.
-            If DBType = DataBaseTypeEnum.MSACCESS Then
+            If DBType = DataBaseTypeEnum.SQLSERVER Then
                 strSQL = "select cm.custno,cm.code,c.name, cdnat=case cm.cardnature when 1 then 'Credit' else 'Debit' end, " & _
                         "bknat=case cm.banktype when 1 then 'Own Bank' else 'Other Bank' end, " & _
                         "u.alphacode,u.code " & _

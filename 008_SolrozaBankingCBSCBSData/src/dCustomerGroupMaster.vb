@@ -321,7 +321,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             pCustIds = ValidateCodeList(pCustIds)
             ' The table name carries the terminal id, so statements run from different terminals
             ' do not overwrite each other's rows.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 TempTable = "#PartyStmtTemp" & pTerminalId
             Else
                 TempTable = "PartyStmtTemp" & pTerminalId
@@ -353,7 +353,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
                 ssql = ssql & " order by acno"
 
 
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(ssql, False, 180)
                 Else
                     ExecuteQuery(ssql, True, 180)
@@ -363,7 +363,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
 
                 ' With no movement in the period, closing balance is set equal to opening balance.
                 ssql = "update " & TempTable & " set clbal=opbal"
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(ssql, False, 180)
                 Else
                     ExecuteQuery(ssql, True, 180)
@@ -466,7 +466,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
                 End If
                 ssql = ssql & " order by acno,tdate,recno"
 
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ExecuteQuery(ssql, False, 180)
                 Else
                     ExecuteQuery(ssql, True, 180)
@@ -479,7 +479,7 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetStatementListForMultipleAc", gModuleName, True)
         Finally
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
             Else
                 If Not TempTable.Trim() = "" Then

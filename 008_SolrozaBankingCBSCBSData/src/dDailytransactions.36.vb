@@ -47,8 +47,8 @@ Partial Public Class dDailytransactions
 
         Try
             ' Each terminal gets its own work table through the pTerminalId suffix, so parallel
-            ' runs do not share rows. On DB2 the name carries a # prefix.
-            If DBType = EnumClass.DataBaseTypeEnum.DB2 Then
+            ' runs do not share rows. On SQL Server the name carries a # prefix.
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 sTempTable = "#PartyStmtTemp" & pTerminalId
             Else
                 sTempTable = "PartyStmtTemp" & pTerminalId
@@ -176,7 +176,7 @@ Partial Public Class dDailytransactions
                 End If
             End If
             sQuery = sQuery & " order by acno,tdate,recno"
-            If DBType = EnumClass.DataBaseTypeEnum.DB2 Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ExecuteQuery(sQuery, False, 180)
             Else
                 ExecuteQuery(sQuery, True, 180)

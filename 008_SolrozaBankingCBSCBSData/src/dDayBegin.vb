@@ -9,7 +9,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ''' <summary>
 ''' Data layer for the day begin steps. Each method builds SQL for the current DBType
-''' (SQLServer, SQLServer2005 or Oracle) and runs it through the inherited query helpers. Errors
+''' (SQLServer or Oracle) and runs it through the inherited query helpers. Errors
 ''' are rethrown through LANVOVEXError with the method name and gModuleName.
 ''' </summary>
 Public Class dDayBegin
@@ -32,7 +32,7 @@ Public Class dDayBegin
 			ElseIf DBType = DataBaseTypeEnum.Oracle Then
 				strQRY = "update branchmaster set systemlock = 0,lasttrndate=workingdate,workingdate = (select workingdate from bankparameters where RowNum<2) " & _
 						"where code not in (select branchcode from calender where holidaydate = (select workingdate from bankparameters where RowNum<2))"
-			ElseIf DBType = DataBaseTypeEnum.SQLServer2005 Then
+			ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQRY = "update branchmaster set systemlock = 0,lasttrndate=workingdate, workingdate = (select top 1 workingdate from bankparameters) " & _
 							"where code not in (select branchcode from calender where holidaydate = (select top 1 workingdate from bankparameters))"
 			End If
@@ -45,7 +45,7 @@ Public Class dDayBegin
 			ElseIf DBType = DataBaseTypeEnum.Oracle Then
 				strQRY = "update branchmaster set lasttrndate=workingdate,workingdate = (select workingdate from bankparameters where RowNum<2) " & _
 						"where code in (select branchcode from calender where holidaydate = (select workingdate from bankparameters where RowNum<2))"
-			ElseIf DBType = DataBaseTypeEnum.SQLServer2005 Then
+			ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQRY = "update branchmaster set lasttrndate=workingdate, workingdate = (select top 1 workingdate from bankparameters) " & _
 							"where code in (select branchcode from calender where holidaydate = (select top 1 workingdate from bankparameters))"
 			End If
@@ -162,7 +162,7 @@ Public Class dDayBegin
 	End Function
 
 	''' <summary>
-	''' SQLServer hands off to the bulk copy version, while Oracle and SQLServer2005 use the
+	''' SQLServer hands off to the bulk copy version, while Oracle uses the
 	''' statements below. The target month table must already exist, as built by
 	''' CreateMonthTrnTable.
 	''' </summary>
@@ -337,7 +337,7 @@ Public Class dDayBegin
 			ElseIf DBType = DataBaseTypeEnum.Oracle Then
 				strQRY = " UPDATE accounts a SET openingbalance = (SELECT NVL (g.clearbalance, 0) + NVL (g.pendingclg, 0) FROM glpl g WHERE a.acno = g.acno) " & _
 						   "WHERE a.acno IN (SELECT a.acno FROM accounts a, glpl g WHERE a.acno = g.acno AND (a.openingbalance) <> (NVL (g.clearbalance, 0) + NVL (g.pendingclg, 0)))"
-			ElseIf DBType = DataBaseTypeEnum.SQLServer2005 Then
+			ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQRY = " update accounts set openingbalance = isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0)  " & _
 						  "from glpl g where accounts.acno = g.acno  and (accounts.openingbalance)<>(isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0))"
 
@@ -345,7 +345,7 @@ Public Class dDayBegin
 			ExecuteQuery(strQRY, False, 360)
 			' On SQL Server the ACCUMSTAFFIINT setting decides whether accumulatedint is
 			' added. A missing key reads as an empty string and so counts as not "1". Oracle
-			' and SQLServer2005 always add it. With clearbalance 5000, pendingclg 200,
+			' always adds it. With clearbalance 5000, pendingclg 200,
 			' penalaccumulatedint 30 and accumulatedint 70, the result is 5230 when the
 			' setting is "1" and 5300 otherwise.
 			If DBType = DataBaseTypeEnum.SQLServer Then
@@ -369,7 +369,7 @@ Public Class dDayBegin
 											   "+ NVL (g.accumulatedint, 0)" & _
 										 ")" & _
 								  ")"
-			ElseIf DBType = DataBaseTypeEnum.SQLServer2005 Then
+			ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 				strQRY = " update accounts set openingbalance = isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0)  + isnull(g.penalaccumulatedint, 0) + isnull(g.accumulatedint, 0) " &
 						 " from accountmaster g where accounts.acno = g.acno  and (accounts.openingbalance) <> (isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0)  + isnull(g.penalaccumulatedint, 0) + isnull(g.accumulatedint, 0)) "
 			End If
@@ -398,7 +398,7 @@ Public Class dDayBegin
 												   "+ NVL (g.accumulatedint, 0)" &
 											 ")" &
 									  ")"
-				ElseIf DBType = DataBaseTypeEnum.SQLServer2005 Then
+				ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 					strQRY = " update accounts set openingbalance = isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0)  + isnull(g.penalaccumulatedint, 0) + isnull(g.accumulatedint, 0) " &
 							 " from accountmaster g where accounts.acno = g.acno  and (accounts.openingbalance) <> (isnull(g.clearbalance, 0) + isnull(g.pendingclg, 0)  + isnull(g.penalaccumulatedint, 0) + isnull(g.accumulatedint, 0))" & _
 							 " and accounts.basetype=5 and  isnull(g.InterestIndDr,0)=2 and isnull(g.NPACode,0) > 0 "

@@ -804,7 +804,7 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
                         " where a.ReceiptInCustody = 1 " & _
                         " and ( a.IsCustodyAuthorised is null or a.IsCustodyAuthorised = 0 ) and a.BranchCode = " & pBranchId & _
                         " and CustodyOperator <> " & pSpr
-            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+            ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 pstrSQL = " Select AcNo,DepositNumber,CustodyDate,U.AlphaCode as operator " & _
                 " from depositmaster a left outer join Users U " & _
                 " on a.custodyoperator = U.code" & _

@@ -188,7 +188,7 @@ Public Class dGLHeadFinalMapping
 
             ' Sorting on Selected descending puts the already-mapped heads first. MS Access
             ' gets the bare column name acno, while other database types keep the a. alias.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+            If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 strSQLQuery = strSQLQuery & " order by selected desc,acno "
             Else
                 strSQLQuery = strSQLQuery & " order by selected desc,a.acno "

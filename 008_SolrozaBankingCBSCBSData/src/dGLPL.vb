@@ -363,7 +363,7 @@ Public Class dGLPL
                     sqlStr = r_SQL
                 End If
                 ''''''''''''''''''''''''''''''''''
-            ElseIf DBType = DataBaseTypeEnum.MSACCESS Then
+            ElseIf DBType = DataBaseTypeEnum.SQLSERVER Then
 
                 ' The XML path has no temp table. History comes from monthlytrnview and the
                 ' working day from dailytransactions, joined by UNION ALL when the range

@@ -108,7 +108,7 @@ Public Class dLDB
             Try
                 CurrentUICulture = System.Threading.Thread.CurrentThread.CurrentUICulture
                 strCulture = CurrentUICulture.TextInfo.CultureName
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strTable = "#tmpStats"
                 Else
                     ' Oracle copies are real tables, so each call gets a random suffix from 0 to
@@ -117,7 +117,7 @@ Public Class dLDB
                     Randomize()
                     strTable = "tmpStats_" & (CInt(Rnd() * 10000000)).ToString
                 End If
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' Builds a working copy of the en-US rows, then overwrites descr and langid
                     ' with the current UI language's text where a translation exists. Codes with
                     ' no translation keep their English description, so the list is never shorter
@@ -216,13 +216,13 @@ Public Class dLDB
             Try
                 CurrentUICulture = System.Threading.Thread.CurrentThread.CurrentUICulture
                 strCulture = CurrentUICulture.TextInfo.CultureName
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strTable = "#tmpStats"
                 Else
                     Randomize()
                     strTable = "tmpStats_" & (CInt(Rnd() * 10000000)).ToString
                 End If
-                If DBType = Enums.EnumClass.DataBaseTypeEnum.MSACCESS Then
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     sqlQuery = "select * into " & strTable & " from  " & TableName(LDBCode) & "  where langid = 'en-US'"
                     Call ExecuteQuery(sqlQuery, False, 180)
                     If Not strCulture.Trim.ToUpper = "EN-US" Then

@@ -57,7 +57,7 @@ Public Class dLimit
            Try
                Dim strQuery As String = ""
                If IsNothing(sQuery) Then
-                   If DBType = DataBaseTypeEnum.MSACCESS Then
+                   If DBType = DataBaseTypeEnum.SQLSERVER Then
                        If pFieldName = LimitListForEnum.OverDraftLimit Then
                            strQuery = "select l.limitnumber,l.DocEffectiveDate,l.DocRenewalDate, " & _
                                " l.drawingpower,l.stockvalue,s.descr as secnature,ln.descr as limnature from securitynature s right outer join  Limit l on " & _
@@ -584,7 +584,7 @@ Public Class dLimit
                        strDateChecking = strDateChecking & " AND (l.stockrenewaldate IS NULL or (DATEADD(DAY," & iGraceDPLimit & ",l.stockrenewaldate)>='" & GetDateStringForSQL(vWorkingdate, False) & "' and " & GetIsNullForSQL() & "(l.todatint,0)=0)) "
                    End If
                End If
-               If DBType = DataBaseTypeEnum.MSACCESS Then
+               If DBType = DataBaseTypeEnum.SQLSERVER Then
 
                    strQuery = "select l.limitnumber,ln.descr,sn.descr,l.sanctiondate,l.amount,l.stockvalue,l.margin,l.drawingpower from " & _
                                "securitynature sn  right outer join Limit l on l.securitycode= sn.code left outer join limitnature ln on " & _

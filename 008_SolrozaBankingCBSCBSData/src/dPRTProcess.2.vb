@@ -63,7 +63,7 @@ Partial Public Class dPRTProcess
                     End If
                     ' Access has no Create Table ... as select, so it copies rows with select ...
                     ' into instead.
-                    If DBType = DataBaseTypeEnum.MSACCESS Then
+                    If DBType = DataBaseTypeEnum.SQLSERVER Then
                         TS.Append(" select m.acno,m.depositnumber,m.amount,m.crdr,m.Particulars,m.trndate into " & TblName & " from monthlytransactions m, Accounts A, AccountType at ")
                     Else
                         TS.Append(" Create Table " & TblName & " as select m.acno,m.depositnumber,m.amount,m.crdr,m.Particulars,m.trndate from monthlytransactions m, Accounts A, AccountType at ")

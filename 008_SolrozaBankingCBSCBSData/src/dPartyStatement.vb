@@ -101,7 +101,7 @@ Public Class dPartyStatement
         Dim strSqlUL As String = ""
         Dim rsData As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' In T-SQL, the '#' prefix makes a session-local temporary table. On Oracle the
                 ' table is an ordinary one, and the terminal and user ids in the name keep
                 ' concurrent runs apart. Example: terminal 12 and user 5 give
@@ -116,7 +116,7 @@ Public Class dPartyStatement
             ' Nil-transaction mode writes one synthetic "No Transactions" row for each account in
             ' the range that has no balances row between pFromDate and pToDate.
             If pOnlyNillTrnAc Then
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' opbal is the opening balance of the first balances row after pToDate. When
                     ' there is none, it falls back to the account's opening balance.
                     strSqlUL = "select a.acno,'" & GetDateStringForSQL(pToDate, False) & "' as tdate,' ' as trntype,'No Transactions' as particulars, 0 as chequenumber," &
@@ -141,7 +141,7 @@ Public Class dPartyStatement
                     strSqlUL = strSqlUL & " and  " & GetIsNullForSQL() & "(a.status,0)<>9"
                 End If
                 strSqlUL = strSqlUL & " order by acno"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
@@ -149,14 +149,14 @@ Public Class dPartyStatement
                 ' With no movement in the period, the closing balance equals the opening one, so
                 ' clbal is overwritten with opbal once the table exists.
                 strSqlUL = "update " & strPartyStmtTblName & " set clbal=opbal"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
                 End If
                 strSqlUL = "select * from " & strPartyStmtTblName & " order by acno,tdate,recno"
             Else
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' This branch is T-SQL (isnull, select ... into). Accounts drives a left outer
                     ' join, so an account with no qualifying daily row still yields one row with
                     ' null transaction fields. The Oracle branch below joins dailytransactions
@@ -231,7 +231,7 @@ Public Class dPartyStatement
                         End If
                     End If
 lblContinue:
-                    If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         strSqlUnion = strSqlUnion & " select a.acno as acno,m.trndate as tdate,trntype=isnull((select name from transactiontype  where code=m.type),''),m.particulars, " & _
                         "Isnull(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  " & _
                         "m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  " & _
@@ -248,7 +248,7 @@ lblContinue:
                     End If
                     ' T-SQL accepts INTO only in the first SELECT of a UNION. INTO is therefore
                     ' added here only when no daily SELECT comes before this one.
-                    If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         If pFromDate = pWorkingDate Or pToDate = pWorkingDate Then
                             GoTo lblcontinue1
                         Else
@@ -305,7 +305,7 @@ lblcontinue1:
                     End If
                 End If
                 strSqlUL = strSqlUL & " order by acno,tdate,recno"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
@@ -336,7 +336,7 @@ lblcontinue1:
         Finally
             ' On the T-SQL path, the '#' table belongs to the session, so only the connection is
             ' closed. On Oracle the table is permanent and is dropped here, also after a failure.
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.cnClose()
             Else
                 If strPartyStmtTblName.Trim <> "" Then DropTableExist(strPartyStmtTblName, True)
@@ -450,7 +450,7 @@ lblcontinue1:
         Dim pTable As String = Nothing
         Dim pVal As Object
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The suffix is day, 12-hour hour, minute, second and hundredths: the 14th at
                 ' 3:07:09.42 gives MonthlyTemp1403070942.
                 pTable = "#MonthlyTemp" & DateTime.Now.ToString("ddhhmmssff")
@@ -465,20 +465,20 @@ lblcontinue1:
                             " where Acno = " & pAcNo & " and  crdr < 4 and authorised=1   and  " & GetIsNullForSQL() & "(status,0)=0 and (type<27 or type is null) and vouchertype<> 1012 and   trndate  >= '" & GetDateStringForSQL(CDate(GetYearEndDate(CDate(pFDate))), False) & "' and trndate  < '" & GetDateStringForSQL(CDate(pFDate), False) & "'    and branchcode=" & pBrcode & " "
             End If
 
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
             End If
             ' Index names take a fresh timestamp, so they may differ from the table suffix.
             pStr = "create index ix_tmpDT" & DateTime.Now.ToString("ddhhmmssff") & " on " & pTable & " (trnDate)"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
             End If
             pStr = "create index ix_tmpVDT" & DateTime.Now.ToString("ddhhmmssff") & " on " & pTable & " (ValueDate)"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
@@ -486,7 +486,7 @@ lblcontinue1:
             ' Back-valued rows are dropped after the copy: an entry posted on the 10th with a
             ' value date of the 3rd does not count.
             pStr = " Delete From " & pTable & " where valuedate is not null and valuedate<>trndate"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
@@ -501,7 +501,7 @@ lblcontinue1:
         Finally
             ' On the T-SQL path, the '#' table ends with the session, so only the connection is
             ' closed. On Oracle, the table is dropped even after a failure.
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.cnClose()
             Else
                 DropTableExist(pTable, True)
@@ -519,7 +519,7 @@ lblcontinue1:
         Dim pTable As String = Nothing
         Dim pVal As Object
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 pTable = "#MonthlyTemp" & DateTime.Now.ToString("ddhhmmssff")
             Else
                 pTable = "MonthlyTemp" & DateTime.Now.ToString("ddhhmmssff")
@@ -533,25 +533,25 @@ lblcontinue1:
                 pStr = " select Amount,trnDate,ValueDate into " & pTable & " from MonthlyTrnView  " & _
                                 " where Acno = " & pAcNo & " and  crdr > 3 and authorised=1   and  " & GetIsNullForSQL() & "(status,0)=0 and (type<27 or type is null) and vouchertype<> 1012 and   trndate  >= '" & GetDateStringForSQL(CDate(GetYearEndDate(CDate(pFDate))), False) & "' and  trndate  < '" & GetDateStringForSQL(CDate(pFDate), False) & "'  and branchcode=" & pBrcode & " "
             End If
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
             End If
             pStr = "create index ix_tmpDT" & DateTime.Now.ToString("ddhhmmssff") & " on " & pTable & " (trnDate)"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
             End If
             pStr = "create index ix_tmpVDT" & DateTime.Now.ToString("ddhhmmssff") & " on " & pTable & " (ValueDate)"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
             End If
             pStr = " Delete From " & pTable & " where valuedate is not null and valuedate<>trndate"
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStr, False, 180)
             Else
                 Me.ExecuteQuery(pStr, True, 180)
@@ -563,7 +563,7 @@ lblcontinue1:
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDebitTotal", g_modName, True)
         Finally
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.cnClose()
             Else
                 DropTableExist(pTable, True)
@@ -684,7 +684,7 @@ lblcontinue1:
         Dim rsData As DataTable
         rsData = New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The daily query has no date filter; it takes every qualifying dailytransactions
                 ' row of the account. The operation mode is outer joined, so an account without
                 ' one keeps its rows with a null OprModeDescr.
@@ -726,7 +726,7 @@ lblcontinue1:
                 pStrTrnList = pStrTrnList + " and d.branchcode=" & pBranchCode
             End If
             If pFromDate < pWorkingDate Or pToDate < pWorkingDate Then
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,trntype=isnull((select name from transactiontype  where code=m.type),''),m.particulars, " & _
                     "m.chequenumber as chequenumber,m.depositnumber,m.crdr,m.amount,  " & _
                     "m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  " & _
@@ -801,7 +801,7 @@ lblcontinue1:
         Dim rsData As DataTable
         rsData = New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' The name holds only the terminal id; each run drops and rebuilds the table.
                 strPartyStmtTblName = "#PartyStmtTemp" + CStr(pTerminalId)
             Else
@@ -847,7 +847,7 @@ lblcontinue1:
                 End If
                 ' With no movement in the period, clbal is set equal to opbal.
                 strSqlUL = "update " & strPartyStmtTblName & " set clbal=opbal"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
@@ -1013,7 +1013,7 @@ lblcontinue1:
                     End If
                 End If
                 strSqlUL = strSqlUL & " order by acno,tdate,recno"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
@@ -1026,7 +1026,7 @@ lblcontinue1:
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetStatementListForMultipleAcForEVBEFEN", g_modName, True)
         Finally
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.cnClose()
             Else
                 If strPartyStmtTblName.Trim <> "" Then DropTableExist(strPartyStmtTblName, True)
@@ -1443,7 +1443,7 @@ lblcontinue1:
         Dim strSqlUL As String = ""
         Dim rsData As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Uses the same table name as GetPartyStatementForDab for the same terminal and
                 ' user, so the two methods share it.
                 strPartyStmtTblName = "#PartyStmtTempDAB1" + CStr(pTerminalId) + CStr(pUserId)
@@ -1454,7 +1454,7 @@ lblcontinue1:
             ' previous call under the same name.
             DropTableExist(strPartyStmtTblName, True)
             If pOnlyNillTrnAc Then
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strSqlUL = "select a.acno,'" & pToDate & "' as tdate,' ' as trntype,'No Transactions' as particulars, 0 as chequenumber," & _
                                 "0 as depositnumber,0 as crdr,0 as amount,0 as recno,0 as branchcode, a.customernumber as custno,a.name, " & _
                                 "opbal=isnull((select top 1 isnull(openingbalance,0) from balances where trndate>'" & GetDateStringForSQL(pToDate, False) & "' and acno=a.acno order by trndate),a.openingbalance), " & _
@@ -1476,20 +1476,20 @@ lblcontinue1:
                     strSqlUL = strSqlUL & " and  " & GetIsNullForSQL() & "(a.status,0)<>9"
                 End If
                 strSqlUL = strSqlUL & " order by acno"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
                 End If
                 strSqlUL = "update " & strPartyStmtTblName & " set clbal=opbal"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
                 End If
                 strSqlUL = "select * from " & strPartyStmtTblName & " order by acno,tdate,recno"
             Else
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strSql1 = "select d.acno as acno,d.trndate as tdate,trntype=isnull((select name from transactiontype  where code=d.type),''),d.particulars, Isnull(t.ChequeNo,d.chequenumber) as chequenumber,d.depositnumber,d.crdr,d.amount, " & _
                               "d.auto as recno,d.branchcode,a.name,a.customernumber as custno, a.openingbalance as opbal,  " & _
                               "clbal=isnull(isnull((select isnull(clearbalance,0) from accountmaster where acno=a.acno), " & _
@@ -1541,12 +1541,12 @@ lblcontinue1:
                         End If
                     End If
 lblContinue:
-                    If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,trntype=isnull((select name from transactiontype  where code=m.type),''),m.particulars, Isnull(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  m.closingbalance as clbal,credit=case when crdr<4 then amount else 0 end,debit=case   when crdr>3 then amount else 0 end,balance=isnull(a.openingbalance,0),a.basetype as basetype, a.currencycode,at.alphacode,at.AccountName,a.EefcaPer ,at.code as atype,m.ValueDate,br.alphacode as bralpha ,m.TdBatchNumber,m.ScrollId "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,nvl((select name from transactiontype  where code=m.type),'') as trntype,m.particulars, nvl(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  m.closingbalance as clbal,case when crdr<4 then amount else 0 end as credit, case when crdr>3 then amount else 0 end as debit, balance=nvl(a.openingbalance,0),a.basetype as basetype, a.currencycode,at.alphacode,at.AccountName,a.EefcaPer ,at.code as atype,m.ValueDate,br.alphacode as bralpha ,m.TdBatchNumber,m.ScrollId "
                     End If
-                    If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                    If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         If pFromDate = pWorkingDate Or pToDate = pWorkingDate Then
                             GoTo lblcontinue1
                         Else
@@ -1583,7 +1583,7 @@ lblcontinue1:
                     End If
                 End If
                 strSqlUL = strSqlUL & " order by acno,tdate,recno"
-                If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+                If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     Me.ExecuteQuery(strSqlUL, False, 180)
                 Else
                     Me.ExecuteQuery(strSqlUL, True, 180)
@@ -1743,7 +1743,7 @@ lblcontinue1:
             ' year, 24-hour time to hundredths, the AM/PM designator, and CInt(Rnd*100), a number
             ' from 0 to 100.
             Randomize()
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 pTabl = "#tmp" & Date.Now.ToString("ddMMyyyyHHmmssfftt") & CInt(Rnd(100) * 100)
             Else
                 pTabl = "tmp" & Date.Now.ToString("ddMMyyyyHHmmssfftt") & CInt(Rnd(100) * 100)
@@ -1761,7 +1761,7 @@ lblcontinue1:
             " " & GetIsNullForSQL() & "(a.openingbalance,0) balance,a.basetype as basetype, " & _
             " a.currencycode,at.alphacode,at.code as atype,d.ValueDate,br.alphacode as bralpha,br.name as brname," & _
                     "d.operator,d.supervisor,u1.alphacode as opr1,u2.alphacode as opr2 " & _
-            IIf(DBType = EnumClass.DataBaseTypeEnum.MsAccess, " into " & pTabl, "") & _
+            IIf(DBType = EnumClass.DataBaseTypeEnum.SQLSERVER, " into " & pTabl, "") & _
             " from dailytransactions d left outer join users u1 on d.operator=u1.code" & _
                     " left outer join users u2 on d.supervisor=u2.code " & _
             " ,accounts a, accounttype at,branchmaster br" & _
@@ -1818,7 +1818,7 @@ lblcontinue1:
             Else
                 pStrData = pStrData & pStrData1 & " UNION ALL " & pStrData2
             End If
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.ExecuteQuery(pStrData, False, 180)
             Else
                 Me.ExecuteQuery(pStrData, True, 180)
@@ -1847,7 +1847,7 @@ lblcontinue1:
         Finally
             ' On the T-SQL path, the '#' table ends with the session. On Oracle, the table is
             ' dropped even after a failure.
-            If DBType = EnumClass.DataBaseTypeEnum.MsAccess Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Me.cnClose()
             Else
                 DropTableExist(pTabl, True)

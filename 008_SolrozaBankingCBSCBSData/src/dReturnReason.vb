@@ -68,7 +68,7 @@ Public Class dReturnReason
                 Dim objCulture As CultureInfo = Thread.CurrentThread.CurrentUICulture
                 strSQL2 = objCulture.TextInfo.CultureName
                 Dim lgTypeInteger As Integer
-                If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.msaccess Then
+                If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     strSQL1 = "#tmpStats"
                 Else
                     '--To generate random number for temp table name
@@ -78,7 +78,7 @@ Public Class dReturnReason
                     lgTypeInteger = CInt(Rnd() * 10000000)
                     strSQL1 = "tmpStats_" & lgTypeInteger.ToString()
                 End If
-                If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.msaccess Then
+                If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
                     ' Starts from the en-US rows. Their reason text is then overwritten with the
                     ' UI culture's text for matching codes.
                     strSQLStatement = "select a.* into " & strSQL1 & " FROM ReturnReason a " _

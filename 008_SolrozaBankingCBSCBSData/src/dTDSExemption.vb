@@ -156,7 +156,7 @@ Public Class dTDSExemption
 					tblNameForInterestCalc = "#TmpFifteen" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
 				End If
 
-				If DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
+				If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
 					' Sums interest per account and deposit from transactions that are authorised,
 					' have a null or zero status, have CrDr below 4 and have type 21 or 26, within
 					' the receive-date and customer ranges.
