@@ -21,7 +21,7 @@ Public Class DataCommon
         dbAccess = 5
     End Enum
 
-    Private Const cstKeyGenID As String = "<KEY-GEN-ID>"
+    Private Const cstKeyGenID As String = "CHECKSUM_KEY_PLACEHOLDER"
 
     ''' <summary>
     ''' Getting connection string from secured file 

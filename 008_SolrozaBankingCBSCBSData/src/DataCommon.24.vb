@@ -157,7 +157,7 @@ Partial Public Class DataCommon
                 " select @poutErrMsg='Key Cannot Be NULL' " & vbCrLf & _
                 " return  0 " & vbCrLf & _
                 " End " & vbCrLf & _
-                " if @pCheckSum<>'OFFLINE_KEY_PLACEHOLDER'" & vbCrLf & _
+                " if @pCheckSum<>'CHECKSUM_KEY_PLACEHOLDER'" & vbCrLf & _
                 " BEGIN " & vbCrLf & _
                 " select @poutReturnInd=99 " & vbCrLf & _
                 " select @poutErrMsg='Invalid Key' " & vbCrLf & _

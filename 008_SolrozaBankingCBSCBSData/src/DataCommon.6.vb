@@ -106,7 +106,7 @@ Partial Public Class DataCommon
                 strBuilder.AppendLine("            RETURN;   ")
                 strBuilder.AppendLine("        END IF; ")
                 strBuilder.AppendLine("         ")
-                strBuilder.AppendLine("        IF p_pCheckSum<>'CHANGE_ME_CHECKSUM_KEY' THEN   ")
+                strBuilder.AppendLine("        IF p_pCheckSum<>'CHECKSUM_KEY_PLACEHOLDER' THEN   ")
                 strBuilder.AppendLine("             p_poutErrMsg :='Invalid Key';   ")
                 strBuilder.AppendLine("            RETURN  ;  ")
                 strBuilder.AppendLine("        END IF; ")
@@ -287,7 +287,7 @@ Partial Public Class DataCommon
                 strSQL &= " select @poutErrMsg='Key Cannot Be NULL'  " & vbNewLine
                 strSQL &= " return  99  " & vbNewLine
                 strSQL &= " End " & vbNewLine
-                strSQL &= " if @pCheckSum<>'CHANGE_ME_CHECKSUM_KEY'  " & vbNewLine
+                strSQL &= " if @pCheckSum<>'CHECKSUM_KEY_PLACEHOLDER'  " & vbNewLine
                 strSQL &= " Begin  " & vbNewLine
                 strSQL &= " select @poutErrMsg='Invalid Key'  " & vbNewLine
                 strSQL &= " return  99  " & vbNewLine

@@ -214,7 +214,7 @@ Partial Public Class DataCommon
                 varQuery &= " return  0  " & vbCrLf
                 varQuery &= " End  " & vbCrLf
                 ' Only the expected key lets the procedure go on; any other value ends it at once.
-                varQuery &= " if @pCheckSum<>'YOUR_CHECKSUM_KEY' " & vbCrLf
+                varQuery &= " if @pCheckSum<>'CHECKSUM_KEY_PLACEHOLDER' " & vbCrLf
                 varQuery &= " Begin  " & vbCrLf
                 varQuery &= " select poutReasonID=99  " & vbCrLf
                 varQuery &= " select poutErrMsg='Invalid Key'  " & vbCrLf

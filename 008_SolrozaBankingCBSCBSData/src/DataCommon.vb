@@ -43,7 +43,7 @@ Partial Public Class DataCommon
 
     Public ReadOnly DBType As EnumClass.DataBaseTypeEnum
     Private sServerName As String
-    Private Const cstKeyGenID As String = "KEYGEN_ID_PLACEHOLDER"
+    Private Const cstKeyGenID As String = "CHECKSUM_KEY_PLACEHOLDER"
 
     Public ReadOnly usCulture As CultureInfo
     ''' <summary>

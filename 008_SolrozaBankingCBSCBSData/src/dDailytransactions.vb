@@ -36,7 +36,7 @@ Partial Public Class dDailytransactions
     Const FORPRTDT As Short = 4
     Const FRMACOPENDT As Short = 5
     Const PREVIOUSDAY As Short = 6
-    Private Const cstKeyGenID As String = "<KEY_GEN_ID>"
+    Private Const cstKeyGenID As String = "CHECKSUM_KEY_PLACEHOLDER"
 
 
     Public Function GetUnAuthorisedList(ByVal Acno As Long, Optional ByVal balEnq As Short = 0, Optional ByVal pBranchCode As Integer = 0) As DataTable

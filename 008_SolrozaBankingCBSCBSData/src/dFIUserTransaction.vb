@@ -18,7 +18,7 @@ Public Class dFIUserTransaction
     Inherits DataCommon
 
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dFIUserTransaction"
-    Private Const cstKeyGenID As String = "YOUR_CHECKSUM_KEY"
+    Private Const cstKeyGenID As String = "CHECKSUM_KEY_PLACEHOLDER"
     Public IsUTNDuplicate As Boolean
 
     ''' <summary>

@@ -12,7 +12,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
     ''' This value is sent as the checksum parameter on every call to vstlProc_DailyTransInsert on
     ''' both database paths.
     ''' </summary>
-    Const cstKeyGenID As String = "<CHECKSUM_KEY>"
+    Const cstKeyGenID As String = "CHECKSUM_KEY_PLACEHOLDER"
 
     Public Function GetRecord(ByVal pAutoNo As Integer) As DataTable
         Try
