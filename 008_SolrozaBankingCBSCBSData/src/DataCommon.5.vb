@@ -226,7 +226,7 @@ Partial Public Class DataCommon
                 ' The same auto number is the key written into trnremitdetails,
                 ' pointertransactions, TrnCashInTransit and trnpassbook. It must be taken before
                 ' any of those inserts.
-                sbQry.AppendLine("            v_tmpAutoNo := VSTL_GetNextDailyAuto(p_BranchCode,p_TrnDate); ")
+                sbQry.AppendLine("            v_tmpAutoNo := LANVOVEX_GetNextDailyAuto(p_BranchCode,p_TrnDate); ")
                 sbQry.AppendLine("            insert into dailytransactions  ")
                 sbQry.AppendLine("            (Auto,TrnDate,BranchCode,Acno,DepositNumber,Status,Type,CrDr,Amount,  ")
                 sbQry.AppendLine("            WorkingBalance,Particulars,AcType,LedgerNumber,ChequeNumber,ChequeAlpha,  ")
@@ -469,7 +469,7 @@ Partial Public Class DataCommon
                 sSQL = sSQL & " if @TranCount =0 " & vbCrLf & " Begin " & vbCrLf & "     BEGIN TRANSACTION " & vbCrLf & " End " & vbCrLf & " select @tmpScrollID=@ScrollID " & vbCrLf & " select @tmpTDBatchNo=@TDBatchNumber" & vbCrLf & " BEGIN TRY " & vbCrLf & " select @Offlinemode=isnull(OfflineMode,0)  from bankparameters " & vbCrLf & " if @tmpScrollID=0 " & vbCrLf & " BEGIN " & vbCrLf & " if @CrDr=1 --Cr Cash " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpScrollID=dbo.GetNextRunningNumber 7 " & vbCrLf & " End " & vbCrLf
                 sSQL = sSQL & "         if @CrDr=2      --Cr Clg " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpScrollID=dbo.GetNextRunningNumber 5 " & vbCrLf & " End " & vbCrLf & " if @CrDr=3 or @CrDr=6   --Cr And Dr Transfer " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpScrollID=dbo.GetNextRunningNumber 4 " & vbCrLf & " End " & vbCrLf & " if @CrDr=4  --Dr Cash " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpScrollID=dbo.GetNextRunningNumber 8 " & vbCrLf & " End " & vbCrLf
                 sSQL = sSQL & "     if @CrDr=5  --Dr Clg " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpScrollID=dbo.GetNextRunningNumber 6 " & vbCrLf & " End " & vbCrLf & " End " & vbCrLf
-                sSQL = sSQL & " if @tmpTDBatchNo=0 " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpTDBatchNo=dbo.GetNextRunningNumber 10 " & vbCrLf & " End " & vbCrLf & " --select @tmpAutoNo=isnull(max(auto),0)+1 from dailytransactions where branchcode=@BranchCode And trndate=@TrnDate and auto > 0 " & vbCrLf & " Exec @tmpAutoNo=dbo.VSTL_GetNextDailyAuto @BranchCode,@TrnDate " & vbCrLf & " --Inserting into dailytransactions " & vbCrLf
+                sSQL = sSQL & " if @tmpTDBatchNo=0 " & vbCrLf & " BEGIN " & vbCrLf & " Exec @tmpTDBatchNo=dbo.GetNextRunningNumber 10 " & vbCrLf & " End " & vbCrLf & " --select @tmpAutoNo=isnull(max(auto),0)+1 from dailytransactions where branchcode=@BranchCode And trndate=@TrnDate and auto > 0 " & vbCrLf & " Exec @tmpAutoNo=dbo.LANVOVEX_GetNextDailyAuto @BranchCode,@TrnDate " & vbCrLf & " --Inserting into dailytransactions " & vbCrLf
                 sSQL = sSQL & " insert into dailytransactions " & vbCrLf & " (Auto,TrnDate,BranchCode,Acno,DepositNumber,Status,Type,CrDr,Amount, " & vbCrLf & " WorkingBalance,Particulars,AcType,LedgerNumber,ChequeNumber,ChequeAlpha, " & vbCrLf & " ChequeDate,PassingIndicator,LoanAdjIndicator,FriTransIndicator,VoucherNumber, " & vbCrLf & " VoucherTakenFrom,VoucherType,ScrollID,TokenID,TDBatchNumber,CashierAuto," _
                     & vbCrLf & " CashierOption,AdviceFlag,DenominationFlag,SystemGenerated,CorrectionInd," _
                     & vbCrLf & " CorrectionTime,CorrectionOperator,CorrectionAuthoriser,CorrectionNode," _

@@ -60,7 +60,7 @@ Partial Public Class dAccounts
         Dim sSQL As String
         Try
             If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
-                d = RunSPReturnRS("Account_GetList", New Object() {New Object() {New Object() {"@Option", OleDbType.TinyInt, 2, intListOpt}}, New Object() {New Object() {"@BrCode", OleDbType.Integer, 4, BranchCode}}, New Object() {New Object() {"@AcBaseType", OleDbType.Integer, 4, BaseType}}})
+                d = RunSPReturnRS("Account_GetList", New Object() {New Object() {"@Option", OleDbType.TinyInt, 2, intListOpt}, New Object() {"@BrCode", OleDbType.Integer, 4, BranchCode}, New Object() {"@AcBaseType", OleDbType.Integer, 4, BaseType}})
             ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 Select Case intListOpt
                     ' This option returns only BranchCode and Acno. The other options also return

@@ -105,7 +105,7 @@ Public Class dCustomer
         Try
 
             If Me.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
-                Return RunSPReturnRS("Customer_GetList", {New Object() {New Object() {"@Option", OleDb.OleDbType.TinyInt, 2, intListOpt}}, New Object() {New Object() {"@BrCode", OleDb.OleDbType.Integer, 4, BranchCode}}, New Object() {New Object() {"@NamePattern", OleDb.OleDbType.VarChar, 10, Name}}})
+                Return RunSPReturnRS("Customer_GetList", {New Object() {"@Option", OleDb.OleDbType.TinyInt, 2, intListOpt}, New Object() {"@BrCode", OleDb.OleDbType.Integer, 4, BranchCode}, New Object() {"@NamePattern", OleDb.OleDbType.VarChar, 10, Name}})
             Else
                 If intListOpt = Enums.EnumClass.myListOptions.List_By_CustomerCode Then
                     If BranchCode = 0 Then

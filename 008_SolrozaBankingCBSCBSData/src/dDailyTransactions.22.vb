@@ -7,7 +7,7 @@ Partial Public Class dDailytransactions
     Inherits Solroza.Banking.CBS.CBSData.DataCommon
 #Region " Stored Procedure Implementation "
     ''' <summary>
-    ''' Inserts one daily transaction through lanvovexProc_DailyTransInsert on the caller's
+    ''' Inserts one daily transaction through vstlProc_DailyTransInsert on the caller's
     ''' connection and transaction. It then copies the new entry number into pobjDB.dlyAuto, and the
     ''' returned scroll and batch numbers into .dlyScrollID and .dlyTDBatchNo. It never commits,
     ''' rolls back or closes anything, because cnSP and objBeginTrnObj belong to the caller.
@@ -31,7 +31,7 @@ Partial Public Class dDailytransactions
                     ' command would run outside that unit of work.
                     oraCmdDailyTransSP.Transaction = objBeginTrnObj
                     oraCmdDailyTransSP.CommandType = CommandType.StoredProcedure
-                    oraCmdDailyTransSP.CommandText = "lanvovexProc_DailyTransInsert"
+                    oraCmdDailyTransSP.CommandText = "vstlProc_DailyTransInsert"
                     ' Each parameter name has to match an argument of the procedure and the name
                     ' used to read it back after ExecuteNonQuery. This path uses a "p_" prefix and
                     ' the other path uses "@", so a rename must be made in both places.
@@ -164,7 +164,7 @@ Partial Public Class dDailytransactions
                     cmdDailyTransSP = cnSP.CreateCommand
                     cmdDailyTransSP.Transaction = objBeginTrnObj
                     cmdDailyTransSP.CommandType = CommandType.StoredProcedure
-                    cmdDailyTransSP.CommandText = "lanvovexProc_DailyTransInsert"
+                    cmdDailyTransSP.CommandText = "vstlProc_DailyTransInsert"
                     cmdDailyTransSP.Parameters.Add(GetDBParameter(cmdDailyTransSP, "@pCheckSum", System.Data.DbType.String, cstKeyGenID, ParameterDirection.Input))
                     ' pAuto is still 0 here and only acts as the initial value; the procedure's
                     ' output replaces it.

@@ -8,7 +8,7 @@ Partial Public Class dDailytransactions
 
     'Inserting a Record
     Private Function Proc_InsertOfflineTrans_SP(ByRef pobjDB As dTransactions, ByRef cnSP As System.Data.Common.DbConnection, ByRef objBeginTrnObj As System.Data.Common.DbTransaction) As Boolean
-        ' Inserts one daily transaction row through vstlProc_DailyTransInsertNew inside the
+        ' Inserts one daily transaction row through lanvovexProc_DailyTransInsertNew inside the
         ' caller's transaction. It then copies the generated id, scroll id and batch number back
         ' onto pobjDB. The caller owns the connection and transaction: this method never opens,
         ' commits or rolls back either. Only one of the two command variables is used per call,
@@ -30,7 +30,7 @@ Partial Public Class dDailytransactions
                     ' with the caller's other work in that transaction.
                     cnDailySP.Transaction = objBeginTrnObj
                     cnDailySP.CommandType = CommandType.StoredProcedure
-                    cnDailySP.CommandText = "vstlProc_DailyTransInsertNew"
+                    cnDailySP.CommandText = "lanvovexProc_DailyTransInsertNew"
                     ' The checksum comes from cstKeyGenID, not from pobjDB.
                     cnDailySP.Parameters.Add("p_pCheckSum", OracleClient.OracleType.VarChar).Value = cstKeyGenID
                     ' This output-only parameter returns the generated record id. It is read after
@@ -161,7 +161,7 @@ Partial Public Class dDailytransactions
                     cmdDailySP = cnSP.CreateCommand
                     cmdDailySP.Transaction = objBeginTrnObj
                     cmdDailySP.CommandType = CommandType.StoredProcedure
-                    cmdDailySP.CommandText = "vstlProc_DailyTransInsertNew"
+                    cmdDailySP.CommandText = "lanvovexProc_DailyTransInsertNew"
                     cmdDailySP.Parameters.Add(GetDBParameter(cmdDailySP, "@pCheckSum", System.Data.DbType.String, cstKeyGenID, ParameterDirection.Input))
                     ' The initial value of an Output parameter is not sent. The id comes back as
                     ' Int32 and is widened into the Long.

@@ -497,7 +497,7 @@ LBL_InsertTrans:
 
         Dim lobjCmd As DbCommand
 
-        Const cstStoredProcedure As String = "lanvovexProc_DailyTransInsert"
+        Const cstStoredProcedure As String = "vstlProc_DailyTransInsert"
         Dim lstrErrMsg As String = ""
 
         Try

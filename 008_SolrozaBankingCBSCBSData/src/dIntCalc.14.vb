@@ -183,7 +183,7 @@ Partial Public Class dIntCalc
         Return String.Join(",", lstAcTypes.ToArray())
     End Function
     ''' <summary>
-    ''' This sends one account's interest-application figures to LANVOVEX_UpdateDetailforSBInt.
+    ''' This sends one account's interest-application figures to VSTL_UpdateDetailforSBInt.
     ''' Amounts go as Currency, and the three indicators go as Int16.
     ''' </summary>
     Public Function InsertIntApplDtl_FromIntApply_Through_SP(ByVal pAcno As Double, ByVal pBrCode As Integer, ByVal pIntApplyDate As DateTime, ByVal pIntFromDate As DateTime, _
@@ -210,7 +210,7 @@ Partial Public Class dIntCalc
                 dCn = cnOpenSP()
                 dCmd = dCn.CreateCommand()
                 dCmd.CommandType = CommandType.StoredProcedure
-                dCmd.CommandText = "LANVOVEX_UpdateDetailforSBInt"
+                dCmd.CommandText = "VSTL_UpdateDetailforSBInt"
 
                 dCmd.Parameters.Add(GetDBParameter(dCmd, "@Acno", System.Data.DbType.Int64, pAcno, ParameterDirection.Input))
                 dCmd.Parameters.Add(GetDBParameter(dCmd, "@pIntApplyDate", System.Data.DbType.DateTime, pIntApplyDate, ParameterDirection.Input))

@@ -37,9 +37,9 @@ Public Class dNewAccounts
             ' and any other database type gets Nothing.
             If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                 Dim cmd(2) As Object
-                cmd(0) = New Object() {New Object() {"@Option", OleDbType.TinyInt, 2, intListOpt}}
-                cmd(1) = New Object() {New Object() {"@BrCode", OleDbType.Integer, 4, BranchCode}}
-                cmd(2) = New Object() {New Object() {"@AcBaseType", OleDbType.Integer, 4, BaseType}}
+                cmd(0) = New Object() {"@Option", OleDbType.TinyInt, 2, intListOpt}
+                cmd(1) = New Object() {"@BrCode", OleDbType.Integer, 4, BranchCode}
+                cmd(2) = New Object() {"@AcBaseType", OleDbType.Integer, 4, BaseType}
                 Return Me.RunSPReturnRS("Account_GetList", cmd)
             ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 Dim sSQL As String
