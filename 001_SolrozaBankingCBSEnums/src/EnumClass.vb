@@ -2720,12 +2720,11 @@ Public Class EnumClass
     End Enum
 
     Public Enum FIUserType
-        DailyDepositAgent
-        iNormalUser
-        iBankUser
-        iFranchisedUser
-        iDailyDepositAgent
-        iHRAdminUser
+        iNormalUser = 0
+        iBankUser = 1
+        iFranchisedUser = 2
+        iDailyDepositAgent = 3
+        iHRAdminUser = 4
         cFIUser
     End Enum
 
@@ -5256,7 +5255,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum UserIndicator
-        Discarded
+        Discarded = 9
     End Enum
 
     Public Enum VaultMasterStatusEnum

@@ -255,7 +255,7 @@ Partial Public Class bUsers
             End If
             ' A daily deposit agent needs a non-zero agent code that also passes the duplicate
             ' check.
-            If UserType = EnumClass.FIUserType.DailyDepositAgent Then
+            If UserType = EnumClass.FIUserType.iDailyDepositAgent Then
                 If DailyAgentCode = 0 Then
                     ErrorStr = ErrorStr & " Daily Deposit Agent Code can not be blank."
                     IsValid = False
