@@ -47,7 +47,7 @@ Module Program
                         Try
                             engine.ExecuteBatch(sql, New List(Of SqlParam)(), sink)
                         Catch ex As Exception
-                            sink.Error(If(TryCast(ex, TdsException), New TdsException(ex.Message)))
+                            sink.Error(If(TryCast(ex, TdsException), New TdsException(If(TryCast(ex, PostgresException)?.MessageText, ex.Message))))
                         End Try
                         If sink.Failed IsNot Nothing Then
                             Console.Error.WriteLine(Path.GetFileName(file) & " (batch at line " & startLine & "): " & sink.Failed)

@@ -193,6 +193,7 @@ Friend Class TdsSession
             Select Case m.Type
                 Case 1
                     Dim sql = Encoding.Unicode.GetString(m.Data, CInt(r.BaseStream.Position), m.Data.Length - CInt(r.BaseStream.Position))
+                    sink.SchemaOnly = sql.IndexOf("FMTONLY ON", StringComparison.OrdinalIgnoreCase) >= 0
                     Run(sink, Sub() engine.ExecuteBatch(sql, New List(Of SqlParam)(), sink))
                     TxnEnv(before)
                     sink.Finish(&HFD, False)

@@ -12,6 +12,8 @@ Friend Class TdsSink
     Private hasPending As Boolean, hadResult As Boolean, hadError As Boolean
     ''' <summary>Inside an RPC every statement's DONE is a DONEINPROC.</summary>
     Public InRpc As Boolean
+    ''' <summary>SET FMTONLY ON: the client takes no rows (it would wait for more after them).</summary>
+    Public SchemaOnly As Boolean
 
     Public Sub New(ByVal out As TdsOut, ByVal isCancelled As Func(Of Boolean))
         Me.out = out : Me.isCancelled = isCancelled
@@ -37,14 +39,8 @@ Friend Class TdsSink
         Dim tables As New List(Of String)
         For i = 0 To columns.Count - 1
             Dim c = columns(i)
-            Dim flags = If(c.AllowNull, 1, 0)
-            If c.IsIdentity Then
-                flags = flags Or &H10
-            ElseIf withBrowseInfo AndAlso Not String.IsNullOrEmpty(c.BaseTable) Then
-                flags = flags Or &H4          ' read/write
-            Else
-                flags = flags Or &H8          ' updatability unknown
-            End If
+            ' nullable; identity (read-only) or updatable (the client takes bit 3 as "not read-only")
+            Dim flags = If(c.AllowNull, 1, 0) Or If(c.IsIdentity, &H10, &H8)
             w.Write(0) : w.Write(CUShort(flags))
             types(i).WriteTypeInfo(w, True)
             TdsOut.WriteB(w, c.Name)
@@ -75,6 +71,7 @@ Friend Class TdsSink
 
     Public Sub Row(ByVal values As Object()) Implements IResultSink.Row
         Check()
+        If SchemaOnly Then Return
         out.W.Write(CByte(&HD1))
         For i = 0 To types.Length - 1
             types(i).WriteValue(out.W, If(i < values.Length, values(i), Nothing))

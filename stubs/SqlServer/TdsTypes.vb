@@ -189,14 +189,14 @@ Friend Class TdsType
                 Dim d = Decimal.Parse(digits, Globalization.CultureInfo.InvariantCulture)
                 Return If(b(0) = 0, -d, d)
             Case GUIDTYPE : Return New Guid(b)
-            Case DATEN : Return Date.MinValue.AddDays(b(0) Or (b(1) << 8) Or (b(2) << 16))
+            Case DATEN : Return Date.MinValue.AddDays(b(0) Or (CInt(b(1)) << 8) Or (CInt(b(2)) << 16))
             Case TIMEN, DATETIME2N, DATETIMEOFFSETN
                 Dim tl = If(Scale <= 2, 3, If(Scale <= 4, 4, 5))
                 Dim units As Long = 0
-                For i = tl - 1 To 0 Step -1 : units = (units << 8) Or b(i) : Next
+                For i = tl - 1 To 0 Step -1 : units = (units << 8) Or CLng(b(i)) : Next
                 Dim ticks = units * CLng(Math.Pow(10, 7 - Scale))
                 If Code = TIMEN Then Return New Date(ticks)
-                Dim dt = Date.MinValue.AddDays(b(tl) Or (b(tl + 1) << 8) Or (b(tl + 2) << 16)).AddTicks(ticks)
+                Dim dt = Date.MinValue.AddDays(b(tl) Or (CInt(b(tl + 1)) << 8) Or (CInt(b(tl + 2)) << 16)).AddTicks(ticks)
                 If Code = DATETIMEOFFSETN Then dt = dt.AddMinutes(BitConverter.ToInt16(b, tl + 3))
                 Return dt
             Case BIGVARCHR, BIGCHAR, TEXT : Return Ansi.GetString(b)
