@@ -127,7 +127,16 @@ Friend Class Frame
         Me.Kind = kind : Me.Src = src
     End Sub
     Public Function Text(ByVal f As TSqlFragment) As String
-        Return Src.Substring(f.StartOffset, f.FragmentLength)
+        Dim t = Src.Substring(f.StartOffset, f.FragmentLength)
+        ' ScriptDom starts an EXISTS predicate (and what begins with one) after the keyword.
+        Dim i = f.StartOffset
+        While i > 0 AndAlso Char.IsWhiteSpace(Src(i - 1))
+            i -= 1
+        End While
+        If i >= 6 AndAlso String.Equals(Src.Substring(i - 6, 6), "exists", StringComparison.OrdinalIgnoreCase) AndAlso (i = 6 OrElse Not Char.IsLetterOrDigit(Src(i - 7))) Then
+            Return Src.Substring(i - 6, f.StartOffset + f.FragmentLength - (i - 6))
+        End If
+        Return t
     End Function
 End Class
 
