@@ -372,6 +372,7 @@ Partial Public Class Engine
 
     ' ---- PostgreSQL ----
 
+    Private Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("TSQL_TRACE") = "1"
     Private Shared ReadOnly TypeErrors As New HashSet(Of String) From {"42P18", "42725", "42883", "42804", "42P08"}
 
     ''' <summary>Runs one statement on PostgreSQL: rewritten, variables bound, under a savepoint in a
@@ -381,6 +382,7 @@ Partial Public Class Engine
                    Optional ByVal behavior As CommandBehavior = CommandBehavior.Default, Optional ByVal noRewrite As Boolean = False)
         If extra Is Nothing Then extra = New Dictionary(Of String, Var)(StringComparer.OrdinalIgnoreCase)
         Dim pgText = If(noRewrite, tsql, Rewrite.ToPostgres(Preprocess(tsql, f, extra)))
+        If Trace Then Console.Error.WriteLine("[engine] " & pgText)
         For attempt = 0 To 1
             Dim untyped = False
             Using cmd = Bind(pgText, f, extra, attempt = 0, untyped)
