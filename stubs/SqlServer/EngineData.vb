@@ -555,7 +555,7 @@ Partial Public Class Engine
 
     ''' <summary>A PostgreSQL column type (as Npgsql names it, with its modifiers) as SQL Server shows it.</summary>
     Friend Shared Function MapColumn(ByVal name As String, ByVal dtn As String) As ColumnInfo
-        Dim c As New ColumnInfo With {.Name = name}
+        Dim c As New ColumnInfo With {.Name = If(name = "?column?", "", name)}
         Dim base = dtn, args As String() = {}
         Dim k = dtn.IndexOf("("c)
         If k >= 0 Then
