@@ -123,7 +123,8 @@ Public Module Rewrite
         "distinct do else end except false fetch for foreign from grant group having in initially intersect into lateral leading limit " &
         "localtime localtimestamp not null offset on only or order placing primary references returning select session_user some symmetric " &
         "table then to trailing true union unique user using variadic when where window with authorization binary collation concurrently " &
-        "cross current_schema freeze full ilike inner is isnull join left like natural notnull outer overlaps right similar tablesample verbose").Split(" "c))
+        "cross current_schema freeze full ilike inner is isnull join left like natural notnull outer overlaps right similar tablesample verbose " &
+        "year month day hour minute second over filter within without").Split(" "c))
 
     Friend Function Name(ByVal n As String) As String
         Dim s = n.ToLowerInvariant()

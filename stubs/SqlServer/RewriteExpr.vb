@@ -169,6 +169,7 @@ Partial Public Module Rewrite
             End If
             i += 1
         End While
+        ForXml(l)
         ' each SELECT: TOP, select list
         i = 0
         While i < l.Count
@@ -178,6 +179,23 @@ Partial Public Module Rewrite
         OrderBy(l)
         LikeAndBlank(l, inSet)
         If l.Exists(Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")) Then OldJoins(l)
+    End Sub
+
+    ''' <summary>(SELECT ',' + x FROM .. ORDER BY .. FOR XML PATH('')) -> (SELECT string_agg(',' + x, '' ORDER BY ..) FROM ..)</summary>
+    Private Sub ForXml(ByVal l As List(Of Tok))
+        Dim x = Find(l, 0, "FOR")
+        If x < 0 OrElse x + 1 >= l.Count OrElse l(x + 1).U <> "XML" Then Exit Sub
+        Dim s = Find(l, 0, "SELECT"), f = Find(l, 0, "FROM")
+        If s < 0 OrElse f < s OrElse f > x Then Exit Sub
+        Dim o = Find(l, f, "ORDER")
+        Dim agg = l.GetRange(s + 1, f - s - 1)
+        Dim ord As List(Of Tok) = Nothing
+        If o >= 0 AndAlso o < x Then ord = l.GetRange(o, x - o) Else o = x
+        l.RemoveRange(o, l.Count - o)
+        Dim k As New List(Of Tok) From {Raw("CAST("), Grp(agg), Raw("AS text), ''")}
+        If ord IsNot Nothing Then OrderBy(ord) : k.AddRange(ord)
+        l.RemoveRange(s + 1, f - s - 1)
+        l.InsertRange(s + 1, {New Tok(TT.W, "string_agg", True), Grp(k)})
     End Sub
 
     Private Sub SelectAt(ByVal l As List(Of Tok), ByVal s As Integer)

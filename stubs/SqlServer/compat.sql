@@ -180,3 +180,4 @@ CREATE OR REPLACE FUNCTION round(double precision, integer, integer) RETURNS dou
 -- SCOPE_IDENTITY(): the last identity value made in this session (NULL when none)
 CREATE OR REPLACE FUNCTION scope_identity() RETURNS numeric LANGUAGE plpgsql VOLATILE AS $$
 BEGIN RETURN lastval(); EXCEPTION WHEN others THEN RETURN NULL; END $$;
+CREATE OR REPLACE FUNCTION square(double precision) RETURNS double precision LANGUAGE sql IMMUTABLE AS 'SELECT $1 * $1';
