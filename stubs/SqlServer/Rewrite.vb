@@ -145,10 +145,10 @@ Public Module Rewrite
             Select Case t.K
                 Case TT.G : sb.Append("("c) : EmitTo(t.Kids, sb) : sb.Append(")"c)
                 Case TT.W
-                    If t.Id AndAlso Not (i + 1 < l.Count AndAlso l(i + 1).K = TT.G AndAlso Not t.T.StartsWith("#")) Then
-                        sb.Append(Name(t.T))
+                    If t.Id AndAlso i + 1 < l.Count AndAlso l(i + 1).K = TT.G AndAlso Text.RegularExpressions.Regex.IsMatch(t.T, "^[A-Za-z_][A-Za-z0-9_$]*$") Then
+                        sb.Append(t.T.ToLowerInvariant())   ' a function's name
                     ElseIf t.Id Then
-                        sb.Append(t.T.ToLowerInvariant())
+                        sb.Append(Name(t.T))
                     Else
                         sb.Append(t.T)
                     End If

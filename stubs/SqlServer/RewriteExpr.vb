@@ -81,6 +81,8 @@ Partial Public Module Rewrite
     End Function
 
     Private Function CastTo(ByVal ex As List(Of Tok), ByVal ty As String) As List(Of Tok)
+        ' T-SQL cuts the fraction off when making an integer; PostgreSQL rounds
+        If (ty = "int" OrElse ty = "bigint" OrElse ty = "smallint") AndAlso Not (ex.Count = 1 AndAlso ex(0).K = TT.N AndAlso Not ex(0).T.Contains(".")) Then ex = Call1("tsql_trunc", ex)
         Dim k As New List(Of Tok)(ex) : k.Add(Raw("AS " & ty))
         Return New List(Of Tok) From {New Tok(TT.W, "CAST"), Grp(k)}
     End Function

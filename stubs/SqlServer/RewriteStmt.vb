@@ -226,6 +226,13 @@ Partial Public Module Rewrite
             If Not joins.ContainsKey(n) Then joins(n) = New List(Of List(Of Tok))
             joins(n).Add(tm)
         Next
+        ' a filter on an outer-joined table alone belongs to its join (SQL Server applied it before the join)
+        For Each tm In rest.ToList()
+            Dim qs = Enumerable.Range(0, Math.Max(tm.Count - 1, 0)).Where(Function(k) tm(k).K = TT.W AndAlso tm(k + 1).T = ".").Select(Function(k) tm(k).T.ToLowerInvariant()).Distinct().ToList()
+            If qs.Count <> 1 Then Continue For
+            Dim n = refs.FindIndex(Function(r) r.AliasName() = qs(0))
+            If n >= 0 AndAlso joins.ContainsKey(n) Then joins(n).Add(tm) : rest.Remove(tm)
+        Next
         Dim nf As New List(Of Tok)
         For n = 0 To items.Count - 1
             If joins.ContainsKey(n) Then Continue For
