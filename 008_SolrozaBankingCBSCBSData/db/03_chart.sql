@@ -354,6 +354,7 @@ CREATE TABLE AccountType (
   IslamicBankingSubType smallint,
   IsPrincipleAdjToInt smallint,
   ExcludeFromMgrDayEndRpt smallint,
+  InterestFreq smallint,
   PRIMARY KEY (Code, CurrencyCode)
 )
 GO
@@ -699,12 +700,12 @@ GO
 -- Starting rows: account types the code only reads (no class inserts an AccountType row).
 -- Type 1 holds the GL heads and type 2 the PL heads (account number BBBB TTT NNNNNN, BaseType 1);
 -- type 10 is savings (BaseType 2) for the J04 scenario; GL/PL also in USD for a second currency.
-INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CummulativeNoncummulative, MaturityAmountRoundOff) VALUES
-  (1, 'INR', 1, 'GENERAL LEDGER', 'GL', 0, 0),
-  (2, 'INR', 1, 'PROFIT AND LOSS', 'PL', 0, 0),
-  (1, 'USD', 1, 'GENERAL LEDGER USD', 'GLUSD', 0, 0),
-  (2, 'USD', 1, 'PROFIT AND LOSS USD', 'PLUSD', 0, 0),
-  (10, 'INR', 2, 'SAVINGS BANK', 'SB', 0, 0)
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
+  (1, 'INR', 1, 'GENERAL LEDGER', 'GL'),
+  (2, 'INR', 1, 'PROFIT AND LOSS', 'PL'),
+  (1, 'USD', 1, 'GENERAL LEDGER USD', 'GLUSD'),
+  (2, 'USD', 1, 'PROFIT AND LOSS USD', 'PLUSD'),
+  (10, 'INR', 2, 'SAVINGS BANK', 'SB')
 GO
 -- Transaction types the vouchers use: 1 cash, 2 clearing, 3 transfer.
 INSERT INTO TransactionType (Code, Name, Cash, Clearing, Transfer, AdviceFlag) VALUES
