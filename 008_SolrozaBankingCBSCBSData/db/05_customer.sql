@@ -1,10 +1,11 @@
 -- Customer master / CIF (J05): customers, KYC, local-language names, cell numbers and providers,
 -- signatures/photos and their pending changes, customer-number changes, customer types, field
--- templates and defaults. This is schema for the SQL Server stand-in (stubs/SqlServer), not a real
--- SQL Server: plain SQL Server DDL, columns and types as bCustomer, bKYCDetails, bCustomerNames,
--- bCustCellDetails, bCellProviderMaster, bCustomerSignatures, bCustSignHistory, bOldSignPhoto,
--- bCustomerChangeHistory, bCustomerTypeControl, bCustomerDefaults, bCustomerFields, bCustTemplateMst
--- and their d-classes name them. Batches are split on lines holding just GO.
+-- templates and defaults, customer documents. This is schema for the SQL Server stand-in
+-- (stubs/SqlServer), not a real SQL Server: plain SQL Server DDL, columns and types as bCustomer,
+-- bKYCDetails, bCustomerNames, bCustCellDetails, bCellProviderMaster, bCustomerSignatures,
+-- bCustSignHistory, bOldSignPhoto, bCustomerChangeHistory, bCustomerTypeControl, bCustomerDefaults,
+-- bCustomerFields, bCustTemplateMst, bCustomerDocument, bCustomerDocReceived and their d-classes
+-- name them. Batches are split on lines holding just GO.
 -- Every table saved through DataCommon.UpdateDataTable has the key the code's WHERE uses.
 
 -- Customers: dCustomer.GetRecord reads SELECT * where Code = n; bCustomer.FillRs writes every column
@@ -442,6 +443,96 @@ CREATE TABLE CustomerDefaults (
 )
 GO
 
+-- Customer documents: the list of documents per customer kind and country (dCustomerDocument: Code =
+-- max(code)+1; status 9 = deleted), and what each customer handed in (dCustomerDocReceived: where
+-- code = n and CustId = m), with its correction queue (SaveDocumentDetailsBeforeCorrection copies
+-- CustomerDocReceived rows into CustomerDocAuthQueue column by column and adds the Corr* columns).
+CREATE TABLE CustomerDocument (
+  Code int NOT NULL,
+  DocumentName varchar(100),
+  CustDate datetime,
+  Individual smallint,
+  NonResidentCitizen smallint,
+  BusinessHouse smallint,
+  Trust smallint,
+  HighNetWorthIndividual smallint,
+  Society smallint,
+  Country smallint,
+  DocumentCategory smallint,
+  CustomerTypeList varchar(255),
+  Operator int,
+  Supervisor int,
+  Status int,
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE CustomerDocReceived (
+  CustId int NOT NULL,
+  Code int NOT NULL,
+  DocumentName varchar(100),
+  ReceivedInd smallint,
+  ReceivedDate datetime,
+  Country int,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(255),
+  EntryDate datetime,
+  Status smallint,
+  Authorised smallint,
+  EntryTime datetime,
+  EntryNode int,
+  AuthoTime datetime,
+  AuthoNode int,
+  DocumentNumber varchar(50),
+  DocumentIssueAuthority varchar(100),
+  DocumentIssuePlace varchar(50),
+  DocumentIssueDate datetime,
+  DocumentExpiryDate datetime,
+  SigntoriesName varchar(100),
+  ScanDoc image,
+  OldScanDoc image,
+  PRIMARY KEY (CustId, Code)
+)
+GO
+CREATE TABLE CustomerDocAuthQueue (
+  CorrBatchId int NOT NULL,
+  CustId int NOT NULL,
+  Code int NOT NULL,
+  DocumentName varchar(100),
+  ReceivedInd smallint,
+  ReceivedDate datetime,
+  Country int,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(255),
+  EntryDate datetime,
+  Status smallint,
+  Authorised smallint,
+  EntryTime datetime,
+  EntryNode int,
+  AuthoTime datetime,
+  AuthoNode int,
+  DocumentNumber varchar(50),
+  DocumentIssueAuthority varchar(100),
+  DocumentIssuePlace varchar(50),
+  DocumentIssueDate datetime,
+  DocumentExpiryDate datetime,
+  SigntoriesName varchar(100),
+  ScanDoc image,
+  OldScanDoc image,
+  CorrOpr int,
+  CorrNode int,
+  CorrDate datetime,
+  CorrTime datetime,
+  CorrAuthorised smallint,
+  CorrStatus smallint,
+  CorrAuthOpr int,
+  CorrAuthNode int,
+  CorrAuthDate datetime,
+  CorrAuthTime datetime,
+  PRIMARY KEY (CorrBatchId, CustId, Code)
+)
+GO
 -- Starting rows.
 -- Field catalogue of this file's tables under their tableList codes (09_startdata.sql), FieldNumber =
 -- column position as dChangeHistory.GenerateTableFieldsList numbers it: bChangeHistory.AddChanges looks
