@@ -318,6 +318,7 @@ Friend Class TdsSession
                 Dim args = c.Params.Skip(2).ToList()
                 If c.Params.Count > 1 Then ApplyDeclarations(args, Convert.ToString(c.Params(1).Value))
                 Dim stmt = If(c.Params.Count > 0, Convert.ToString(c.Params(0).Value), "")
+                sink.SchemaOnly = stmt.IndexOf("FMTONLY ON", StringComparison.OrdinalIgnoreCase) >= 0
                 sink.InRpc = True
                 Run(sink, Sub() engine.ExecuteBatch(stmt, args, sink))
             ElseIf name = "sp_reset_connection" Then

@@ -49,12 +49,14 @@ Friend Class TdsType
     ''' <summary>The wire type for a result column as the engine describes it.</summary>
     Public Shared Function FromColumn(ByVal c As ColumnInfo) As TdsType
         Dim name As String = If(c.SqlType, "").ToLowerInvariant().Trim()
-        Dim size As Integer = c.Size
+        Dim size As Integer = c.Size, prec As Byte = c.Precision, scale As Byte = c.Scale
         Dim p = name.IndexOf("("c)
-        If p > 0 Then
+        If p > 0 Then                                   ' "varchar(50)", "decimal(18,2)"
             Dim args = name.Substring(p + 1).TrimEnd(")"c).Split(","c)
             name = name.Substring(0, p).Trim()
             If args(0).Trim() = "max" Then size = -1 Else Integer.TryParse(args(0), size)
+            If size > 0 AndAlso size <= 38 Then prec = CByte(size)
+            If args.Length > 1 Then Byte.TryParse(args(1), scale)
         End If
         Select Case name
             Case "int" : Return New TdsType(INTN, 4)
@@ -63,8 +65,8 @@ Friend Class TdsType
             Case "bigint" : Return New TdsType(INTN, 8)
             Case "bit" : Return New TdsType(BITN, 1)
             Case "decimal", "numeric"
-                Dim prec As Byte = If(c.Precision = 0, CByte(38), c.Precision)
-                Return New TdsType(If(name = "decimal", DECIMALN, NUMERICN), DecimalLen(prec), prec, c.Scale)
+                If prec = 0 Then prec = 38
+                Return New TdsType(If(name = "decimal", DECIMALN, NUMERICN), DecimalLen(prec), prec, scale)
             Case "money" : Return New TdsType(MONEYN, 8)
             Case "smallmoney" : Return New TdsType(MONEYN, 4)
             Case "float" : Return New TdsType(FLTN, 8)
