@@ -18,7 +18,7 @@ DLL=$DIR/bin/Release/net10.0/SqlServer.dll
 PIDFILE=$DATA/sqlserver.pid
 
 pg() { runuser -u postgres -- "$PGBIN/$1" "${@:2}"; }
-psql_admin() { runuser -u postgres -- psql -h "$DATA" -p "$PGPORT" -d postgres -v ON_ERROR_STOP=1 -qtA "$@"; }
+psql_admin() { runuser -u postgres -- "$PGBIN/psql" -h "$DATA" -p "$PGPORT" -d postgres -v ON_ERROR_STOP=1 -qtA "$@"; }
 
 if [ "$1" = stop ]; then
   if [ -f "$PIDFILE" ] && kill -0 "$(cat "$PIDFILE")" 2>/dev/null; then kill "$(cat "$PIDFILE")"; fi
@@ -57,7 +57,7 @@ if [ -n "$CREATED" ]; then
   fail() { echo "schema load failed; the database is dropped so the next run loads it again" >&2
            psql_admin -v d="$DB" <<<"DROP DATABASE :\"d\""; exit 1; }
   if [ -f "$DIR/compat.sql" ]; then
-    PGPASSWORD=$CBS_PASSWORD psql -h 127.0.0.1 -p "$PGPORT" -U "$CBS_USER" -d "$DB" -v ON_ERROR_STOP=1 -q -f "$DIR/compat.sql" || fail
+    PGPASSWORD=$CBS_PASSWORD "$PGBIN/psql" -h 127.0.0.1 -p "$PGPORT" -U "$CBS_USER" -d "$DB" -v ON_ERROR_STOP=1 -q -f "$DIR/compat.sql" || fail
   fi
   shopt -s nullglob; export LC_COLLATE=C
   FILES=("$DIR"/../../008_SolrozaBankingCBSCBSData/db/*.sql)
