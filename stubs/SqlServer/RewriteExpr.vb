@@ -99,7 +99,7 @@ Partial Public Module Rewrite
     Private Function Func(ByVal name As Tok, ByVal g As Tok, ByVal l As List(Of Tok), ByVal at As Integer) As List(Of Tok)
         Dim a = Split(g.Kids)
         Select Case name.U
-            Case "ISNULL"
+            Case "ISNULL", "COALESCE"
                 If a.Count = 2 Then
                     Dim s = Lit(a(1))
                     If s IsNot Nothing Then Return Call1("isnull_lit", Join({a(0), New List(Of Tok) From {Raw(s & "::text")}}))

@@ -253,14 +253,17 @@ Partial Public Module Rewrite
     ''' <summary>A column definition (name type modifiers) or a table constraint, for PostgreSQL.</summary>
     Private Function ColDef(ByVal it As List(Of Tok)) As List(Of Tok)
         Dim r As New List(Of Tok)
-        Dim k = 0
+        Dim k = 0, isCol = False
         If it.Count > 1 AndAlso Not it(0).Is("CONSTRAINT", "PRIMARY", "UNIQUE", "FOREIGN", "CHECK", "INDEX") AndAlso it(1).K = TT.W Then
             Dim used As Integer
             r.Add(it(0)) : r.Add(Raw(TypeAt(it, 1, True, used)))
-            k = 1 + used
+            k = 1 + used : isCol = True
         End If
         While k < it.Count
             Dim t = it(k)
+            ' T-SQL takes a table constraint after the last column without a comma
+            If isCol AndAlso t.Is("CONSTRAINT", "PRIMARY", "UNIQUE") AndAlso it.Skip(k).Take(6).Any(Function(x) x.K = TT.G) AndAlso
+               Not it.Skip(k).TakeWhile(Function(x) x.K <> TT.G).Any(Function(x) x.Is("DEFAULT", "CHECK", "REFERENCES")) Then r.Add(New Tok(TT.O, ",")) : isCol = False
             If t.Is("IDENTITY") Then
                 Dim opt = ""
                 If k + 1 < it.Count AndAlso it(k + 1).K = TT.G Then
