@@ -2,7 +2,9 @@
 ' PostgreSQL's dialect. Functions that PostgreSQL can take are in compat.sql instead.
 ' The statement is cut into tokens by ScriptDom, nested by parentheses into groups, changed
 ' in place (RewriteExpr.vb: expressions and selects; RewriteStmt.vb: UPDATE/DELETE/DDL) and
-' written out again.
+' written out again. Names are lower-cased (quoted when PostgreSQL reserves them), #t is the temp
+' table "#t", string columns in DDL get COLLATE ci (case-blind, as SQL Server's default collation),
+' ORDER BY puts NULLs first, LIKE becomes ILIKE; SELECT @v = x becomes x AS "@v".
 Imports Microsoft.SqlServer.TransactSql.ScriptDom
 
 Public Module Rewrite

@@ -179,6 +179,18 @@ Partial Public Module Rewrite
             i += 1
         End While
         OrderBy(l)
+        ' x + '' is x in T-SQL whatever x's type ('' converts to 0 and 1900-01-01 too)
+        i = 0
+        While i + 1 < l.Count
+            Dim pm = l(i).K = TT.O AndAlso l(i).T = "+"
+            If pm AndAlso i > 0 AndAlso l(i + 1).K = TT.S AndAlso l(i + 1).T = "''" AndAlso Not (i + 2 < l.Count AndAlso l(i + 2).Is("*", "/", "%")) Then
+                l.RemoveRange(i, 2) : Continue While
+            End If
+            If l(i).K = TT.S AndAlso l(i).T = "''" AndAlso l(i + 1).T = "+" AndAlso l(i + 1).K = TT.O AndAlso (i = 0 OrElse l(i - 1).Is(Bound)) AndAlso i + 2 < l.Count Then
+                l.RemoveRange(i, 2) : Continue While
+            End If
+            i += 1
+        End While
         LikeAndBlank(l, inSet)
         If l.Exists(Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")) Then OldJoins(l)
     End Sub
