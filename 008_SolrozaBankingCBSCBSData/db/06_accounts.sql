@@ -516,6 +516,18 @@ CREATE TABLE TDLink (
 )
 GO
 
+-- Modes of operation (dOperationMode: where code = n; Accounts.OperationMode); IsPassing reads the Minor flag.
+CREATE TABLE OperationMode (
+  code smallint NOT NULL,
+  descr varchar(50),
+  LowerAge smallint,
+  HigherAge smallint,
+  Joint smallint,
+  Minor smallint,
+  PRIMARY KEY (code)
+)
+GO
+
 -- Limits (J20). Loading any account reads them: bAccountMaster.GetRecord -> bLimitAccount.GetLimitDetailsList
 -- (sum of amount, drawingpower, stockvalue and the renewal dates of live limits). Key as dLimitAccount.GetRecord.
 CREATE TABLE LimitAccount (
