@@ -249,16 +249,6 @@ CREATE TABLE AccountMaster (
 )
 GO
 
--- Day balances per account (dBalances: where acno = n and trndate = d; GL heads also per branch).
-CREATE TABLE Balances (
-  BranchCode int NOT NULL,
-  Acno numeric(18,0) NOT NULL,
-  TrnDate datetime NOT NULL,
-  OpeningBalance money,
-  ClosingBalance money,
-  PRIMARY KEY (BranchCode, Acno, TrnDate)
-)
-GO
 
 -- Joint holders (dJointNames: where branchcode = b and auto = n; Auto = max(Auto)+1 per branch).
 CREATE TABLE JointNames (
@@ -458,38 +448,6 @@ CREATE TABLE StopPayment (
 )
 GO
 
--- Statistical codes per account (dAccountcodes: where Acno = n); bAccounts.GetRecord fails without the row.
-CREATE TABLE AccountCodes (
-  BranchCode int,
-  Acno numeric(18,0) NOT NULL,
-  PassingIndicator smallint,
-  AgentCode smallint,
-  NRICode smallint,
-  Authority smallint,
-  MRTP smallint,
-  SSI smallint,
-  Industry smallint,
-  Refinance smallint,
-  Health smallint,
-  TwentyPoint smallint,
-  Purpose smallint,
-  SubPurpose smallint,
-  SCC smallint,
-  SccClassification smallint,
-  PrioritySector smallint,
-  SubSector smallint,
-  GovtGuarantee smallint,
-  Segment smallint,
-  FreezingInd smallint,
-  ActivityCode smallint,
-  DirectorCode smallint,
-  CreditGrade smallint,
-  RelWithDirector smallint,
-  RiskScore int,
-  RiskCategory smallint,
-  PRIMARY KEY (Acno)
-)
-GO
 
 -- Sweep link to a term deposit (dTDLink: where Acno = n); read by GetRecord and GetFlexiDetails.
 CREATE TABLE TDLink (

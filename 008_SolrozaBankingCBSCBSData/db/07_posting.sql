@@ -268,20 +268,6 @@ CREATE TABLE TrnPassingInd (
 )
 GO
 
--- Head-office (inter-branch) GL accounts per branch (J33), as posting reads them: loading a voucher
--- (bDailyTransactions.GetRecord -> dDailytransactions.GetInterBrAccountDetails) counts rows by hoaccountnumber.
-CREATE TABLE BranchHOAccounts (
-  BranchCode int NOT NULL,
-  HOAccountNumber numeric(18,0) NOT NULL,
-  EBankHOAcno numeric(18,0),
-  ATMHOAcno numeric(18,0),
-  HOAcForInterBranch numeric(18,0),
-  BranchGLAcNo numeric(18,0),
-  BrHoAcNo numeric(18,0),
-  ImprestGLAc numeric(18,0),
-  PRIMARY KEY (BranchCode, HOAccountNumber)
-)
-GO
 
 -- User passing levels per level code, branch grade and currency (dPassingLevel, bDailyTransactions.IsPassing:
 -- the limit of the column for the voucher's CrDr, 1 cash/2 clearing/3 transfer credit, 4-6 the debits).
