@@ -35,21 +35,23 @@ Partial Public Class Engine
         EnsureSetup()
         Dim dyn = params IsNot Nothing AndAlso params.Count > 0
         Dim f As New Frame(If(dyn, FrameKind.Dynamic, FrameKind.Batch), sql)
+        Dim savedNoCount = noCount
         Try
             If dyn Then
                 For Each p In params
-                    f.Vars(p.Name) = New Var(p.Name, TType.Parse(p.SqlType, 30), p.Value)
+                    f.Vars(ParamName(p.Name)) = New Var(ParamName(p.Name), TType.Parse(p.SqlType, 30), p.Value)
                 Next
             End If
             RunText(sql, f)
             If dyn Then
                 For Each p In params.Where(Function(x) x.IsOutput)
-                    p.Value = f.Vars(p.Name).Value
+                    p.Value = f.Vars(ParamName(p.Name)).Value
                 Next
             End If
         Catch ex As Exception
             Report(ToTds(ex))
         Finally
+            If dyn Then noCount = savedNoCount
             EndScope(f)
         End Try
     End Sub
@@ -64,7 +66,7 @@ Partial Public Class Engine
             Dim rest = params.Skip(If(params.Count > 1, 2, 1)).ToList()
             Dim stmt = If(params.Count > 0, Conv.ToStr(params(0).Value), "")
             Dim decl = If(params.Count > 1, Conv.ToStr(params(1).Value), "")
-            Dim args = rest.Select(Function(p) New Arg With {.Name = p.Name, .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
+            Dim args = rest.Select(Function(p) New Arg With {.Name = ParamName(p.Name), .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
             Try
                 RunDynamic(stmt, decl, args, FrameKind.Dynamic)
             Catch ex As Exception
@@ -77,7 +79,7 @@ Partial Public Class Engine
         End If
         Dim m = LoadModule(name)
         If m Is Nothing OrElse m.IsFunc Then Throw New TdsException("Could not find stored procedure '" & name & "'.", 2812)
-        Dim cargs = params.Select(Function(p) New Arg With {.Name = p.Name, .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
+        Dim cargs = params.Select(Function(p) New Arg With {.Name = ParamName(p.Name), .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
         Dim status As Object = 0
         Try
             status = RunModule(m, cargs)
@@ -183,6 +185,13 @@ Partial Public Class Engine
             setupDone.Add(db)
         End SyncLock
     End Sub
+
+    ''' <summary>An RPC parameter's name as T-SQL names it (blanks trimmed, with its @); Nothing if positional.</summary>
+    Private Shared Function ParamName(ByVal n As String) As String
+        If String.IsNullOrWhiteSpace(n) Then Return Nothing
+        n = n.Trim()
+        Return If(n.StartsWith("@"), n, "@" & n)
+    End Function
 
     Private Shared Function BareName(ByVal name As String) As String
         name = name.Replace("[", "").Replace("]", "").Trim()

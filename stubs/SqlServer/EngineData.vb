@@ -613,6 +613,7 @@ Partial Public Class Engine
             Case "22003" : Return New TdsException("Arithmetic overflow error: " & pe.MessageText, 8115)
             Case "22001" : Return New TdsException("String or binary data would be truncated.", 8152)
             Case "22P02", "22007", "22008" : Return New TdsException("Conversion failed: " & pe.MessageText, 245)
+            Case "21000" : Return New TdsException("Subquery returned more than 1 value. This is not permitted when the subquery follows =, !=, <, <= , >, >= or when the subquery is used as an expression.", 512)
             Case "42P07" : Return New TdsException("There is already an object named '" & q("""(.+?)""") & "' in the database.", 2714)
             Case "42601" : Return New TdsException("Incorrect syntax: " & pe.MessageText, 102)
             Case "42883" : Return New TdsException(pe.MessageText, 195)

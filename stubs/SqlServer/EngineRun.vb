@@ -387,6 +387,7 @@ Partial Public Class Engine
             If Not args(i).IsDefault Then f.Vars(nm).Value = Conv.Coerce(args(i).Value, f.Vars(nm).Type)
             args(i).Name = nm
         Next
+        Dim savedNoCount = noCount
         nestLevel += 1
         Try
             If nestLevel > 32 Then Throw New TdsException("Maximum stored procedure, function, trigger, or view nesting level exceeded (limit 32).", 217)
@@ -396,6 +397,7 @@ Partial Public Class Engine
             Next
         Finally
             nestLevel -= 1
+            noCount = savedNoCount
             EndScope(f)
         End Try
     End Sub
