@@ -157,7 +157,7 @@ Partial Public Class Engine
         "FROM pg_class c JOIN pg_namespace s ON s.oid = c.relnamespace WHERE c.relkind IN ('r','v','p','m','f') " &
         "AND s.nspname NOT IN ('pg_catalog','information_schema','tsql') AND s.nspname NOT LIKE 'pg_toast%' AND (s.nspname NOT LIKE 'pg_temp%' OR s.oid = pg_my_temp_schema()) " &
         "UNION ALL SELECT name::varchar(128) COLLATE tsql.ci, id, type, type, 1::smallint, 0, crdate FROM tsql.procs",
-        "CREATE OR REPLACE FUNCTION public.object_id(p text, t text DEFAULT NULL) RETURNS int LANGUAGE sql STABLE AS $f$ " &
+        "CREATE OR REPLACE FUNCTION public.object_id(p text) RETURNS int LANGUAGE sql STABLE AS $f$ " &
         "SELECT COALESCE((SELECT c.oid::int FROM pg_class c WHERE c.relname IN (x.n, lower(x.n)) AND c.relkind IN ('r','v','p','m','f') AND pg_table_is_visible(c.oid) LIMIT 1), " &
         "(SELECT id FROM tsql.procs WHERE name = lower(x.n))) FROM (SELECT regexp_replace(replace(replace(btrim(p), '[', ''), ']', ''), '^.*\.', '') AS n) x $f$",
         "CREATE OR REPLACE FUNCTION public.objectproperty(i int, p text) RETURNS int LANGUAGE sql STABLE AS $f$ SELECT CASE lower(p) " &

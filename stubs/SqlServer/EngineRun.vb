@@ -235,17 +235,41 @@ Partial Public Class Engine
             End Try
         End If
         ' The same select with the expressions in place of the assignments, run by PostgreSQL.
+        ' SELECT @s = @s + x + y ... accumulates over the rows: x and y are selected and added row by row.
+        Dim parts As New List(Of List(Of ScalarExpression))
+        For Each sv In sets
+            Dim acc As New List(Of ScalarExpression)
+            Dim e = sv.Expression
+            Do While TypeOf e Is BinaryExpression AndAlso CType(e, BinaryExpression).BinaryExpressionType = BinaryExpressionType.Add
+                acc.Insert(0, CType(e, BinaryExpression).SecondExpression)
+                e = CType(e, BinaryExpression).FirstExpression
+            Loop
+            Dim self = TypeOf e Is VariableReference AndAlso String.Equals(CType(e, VariableReference).Name, sv.Variable.Name, StringComparison.OrdinalIgnoreCase)
+            parts.Add(If(self AndAlso sv.AssignmentKind = AssignmentKind.Equals, acc, Nothing))
+        Next
         Dim text = f.Text(sel), start = sel.StartOffset
-        For Each sv In sets.OrderByDescending(Function(x) x.StartOffset)
-            text = text.Substring(0, sv.StartOffset - start) & f.Text(sv.Expression) & text.Substring(sv.StartOffset - start + sv.FragmentLength)
+        For i = sets.Count - 1 To 0 Step -1
+            Dim sv = sets(i)
+            Dim cols = If(parts(i) Is Nothing, f.Text(sv.Expression), String.Join(", ", parts(i).Select(Function(x) f.Text(x))))
+            text = text.Substring(0, sv.StartOffset - start) & cols & text.Substring(sv.StartOffset - start + sv.FragmentLength)
         Next
         Dim rows = RunQuery(text, f, Nothing)
-        If rows.Count > 0 Then
-            Dim last = rows(rows.Count - 1)
+        For r = 0 To rows.Count - 1
+            If r < rows.Count - 1 AndAlso parts.All(Function(x) x Is Nothing) Then Continue For
+            Dim k = 0
             For i = 0 To sets.Count - 1
-                Assign(sets(i).Variable.Name, sets(i).AssignmentKind, last(i), f)
+                If parts(i) Is Nothing Then
+                    If r = rows.Count - 1 Then Assign(sets(i).Variable.Name, sets(i).AssignmentKind, rows(r)(k), f)
+                    k += 1
+                Else
+                    Dim v = GetVar(sets(i).Variable.Name, f).Value
+                    For Each x In parts(i)
+                        v = Conv.Arith(BinaryExpressionType.Add, v, rows(r)(k)) : k += 1
+                    Next
+                    Assign(sets(i).Variable.Name, AssignmentKind.Equals, v, f)
+                End If
             Next
-        End If
+        Next
         rowCount = rows.Count : lastError = 0
         Return Flow.Normal
     End Function
