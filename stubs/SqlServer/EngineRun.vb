@@ -125,7 +125,6 @@ Partial Public Class Engine
             Case TypeOf s Is DeclareCursorStatement
                 Dim dc = CType(s, DeclareCursorStatement)
                 Dim name = dc.Name.Value
-                If cursors.ContainsKey(name) Then Throw New TdsException("A cursor with the name '" & name & "' already exists.", 16915)
                 cursors(name) = New Cursor With {.SelectText = f.Text(dc.CursorDefinition.Select), .Scope = f}
                 If dc.CursorDefinition.Options.Any(Function(o) o.OptionKind = CursorOptionKind.Local) Then f.LocalCursors.Add(name)
             Case TypeOf s Is OpenCursorStatement
@@ -224,15 +223,18 @@ Partial Public Class Engine
         End If
         If fmtOnly Then Return Flow.Normal
         If qs.FromClause Is Nothing AndAlso qs.WhereClause Is Nothing Then
-            Dim vals As New List(Of Object)
+            Dim vals As List(Of Object) = Nothing
             Try
-                For Each sv In sets
-                    Assign(sv.Variable.Name, sv.AssignmentKind, EvalLocal(sv.Expression, f), f)
+                vals = sets.Select(Function(sv) EvalLocal(sv.Expression, f)).ToList()
+            Catch ex As NotLocal
+            End Try
+            If vals IsNot Nothing Then
+                For i = 0 To sets.Count - 1
+                    Assign(sets(i).Variable.Name, sets(i).AssignmentKind, vals(i), f)
                 Next
                 rowCount = 1 : lastError = 0
                 Return Flow.Normal
-            Catch ex As NotLocal
-            End Try
+            End If
         End If
         ' The same select with the expressions in place of the assignments, run by PostgreSQL.
         ' SELECT @s = @s + x + y ... accumulates over the rows: x and y are selected and added row by row.
