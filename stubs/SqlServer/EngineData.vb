@@ -141,7 +141,7 @@ Partial Public Class Engine
         Dim ps = fc.Parameters
         Dim a = Function(i As Integer) EvalLocal(ps(i), f)
         If FuncNames().Contains(name) AndAlso (fc.CallTarget Is Nothing OrElse TypeOf fc.CallTarget Is MultiPartIdentifierCallTarget) Then
-            Dim m = LoadModule(name)
+            Dim m = LoadFunc(name)
             Dim args = ps.Select(Function(p) New Arg With {.Value = EvalLocal(p, f)}).ToList()
             Return RunModule(m, args)
         End If
@@ -223,6 +223,15 @@ Partial Public Class Engine
                 End Select
         End Select
         Throw New NotLocal
+    End Function
+
+    Private Function LoadFunc(ByVal name As String) As ModuleDef
+        Dim m = LoadModule(name)
+        If m Is Nothing OrElse Not m.IsFunc Then
+            Forget(BareName(name), True, False)
+            Throw New TdsException("Cannot find either column ""dbo"" or the user-defined function or aggregate ""dbo." & name & """, or the name is ambiguous.", 4121)
+        End If
+        Return m
     End Function
 
     ''' <summary>STR(n, length, decimals): right-justified, '*' when it does not fit.</summary>
@@ -320,7 +329,7 @@ Partial Public Class Engine
                 args = RunQuery("SELECT " & argText, f, extra)(0).Select(Function(v) New Arg With {.Value = v}).ToList()
             End If
             Dim nm = "@__f" & extra.Count
-            Dim md = LoadModule(hit.Groups(1).Value)
+            Dim md = LoadFunc(hit.Groups(1).Value)
             extra(nm) = New Var(nm, md.RetType, RunModule(md, args))
             t = t.Substring(0, hit.Index) & nm & t.Substring(j)
         Loop
