@@ -179,6 +179,7 @@ Partial Public Class Engine
                     Case "RTRIM" : Return Conv.ToStr(v).TrimEnd(" "c)
                     Case "SPACE" : Return New String(" "c, Math.Max(0, CInt(Conv.ToDec(v))))
                     Case "STR" : Return Str(v, 10, 0)
+                    Case "QUOTENAME" : Return "[" & Conv.ToStr(v).Replace("]", "]]") & "]"
                     Case "ABS" : Return If(Conv.IsFloat(v), CObj(Math.Abs(CDbl(v))), If(TypeOf v Is Decimal, CObj(Math.Abs(CDec(v))), Conv.Coerce(Math.Abs(Conv.ToDec(v)), TType.Parse(If(TypeOf v Is Long, "bigint", "int")))))
                     Case "FLOOR" : If TypeOf v Is Decimal Then Return Math.Floor(CDec(v))
                     Case "CEILING" : If TypeOf v Is Decimal Then Return Math.Ceiling(CDec(v))
@@ -213,6 +214,12 @@ Partial Public Class Engine
                         If Conv.IsNull(v) OrElse Conv.IsNull(x) OrElse Conv.IsNull(y) Then Return DBNull.Value
                         If Conv.ToStr(x) = "" Then Return Conv.ToStr(v)
                         Return Conv.ToStr(v).Replace(Conv.ToStr(x), Conv.ToStr(y), StringComparison.OrdinalIgnoreCase)
+                    Case "STUFF"
+                        Dim v = a(0), st = a(1), ln = a(2), r = a(3)
+                        If Conv.IsNull(v) OrElse Conv.IsNull(st) OrElse Conv.IsNull(ln) Then Return DBNull.Value
+                        Dim sv = Conv.ToStr(v), i = CInt(Conv.ToDec(st)), l = CInt(Conv.ToDec(ln))
+                        If i < 1 OrElse i > sv.Length OrElse l < 0 Then Return DBNull.Value
+                        Return sv.Substring(0, i - 1) & If(Conv.IsNull(r), "", Conv.ToStr(r)) & sv.Substring(Math.Min(sv.Length, i - 1 + l))
                     Case "CHARINDEX"
                         Dim x = a(0), v = a(1)
                         If Conv.IsNull(v) OrElse Conv.IsNull(x) Then Return DBNull.Value
