@@ -122,7 +122,7 @@ Partial Public Class Engine
             Raw("ROLLBACK")
         End If
         Raw("DISCARD TEMP")
-        cursors.Clear() : handling.Clear()
+        cursors.Clear() : handling.Clear() : saves.Clear()
         noCount = False : fmtOnly = False : browse = False
         rowCount = 0 : lastError = 0 : fetchStatus = -1 : tryDepth = 0 : nestLevel = 0
     End Sub
@@ -301,6 +301,11 @@ Partial Public Class Engine
         Raw("SAVEPOINT tsql_stmt")
         Try
             action()
+        Catch ex As PostgresException When ex.SqlState = "40P01" OrElse ex.SqlState = "40001"
+            ' a deadlock victim's transaction is rolled back whole, as in SQL Server
+            tranCount = 0
+            Raw("ROLLBACK")
+            Throw
         Catch
             Raw("ROLLBACK TO SAVEPOINT tsql_stmt")
             Raw("RELEASE SAVEPOINT tsql_stmt")
