@@ -35,21 +35,23 @@ Partial Public Class Engine
         EnsureSetup()
         Dim dyn = params IsNot Nothing AndAlso params.Count > 0
         Dim f As New Frame(If(dyn, FrameKind.Dynamic, FrameKind.Batch), sql)
+        Dim savedNoCount = noCount
         Try
             If dyn Then
                 For Each p In params
-                    f.Vars(p.Name) = New Var(p.Name, TType.Parse(p.SqlType, 30), p.Value)
+                    f.Vars(ParamName(p.Name)) = New Var(ParamName(p.Name), TType.Parse(p.SqlType, 30), p.Value)
                 Next
             End If
             RunText(sql, f)
             If dyn Then
                 For Each p In params.Where(Function(x) x.IsOutput)
-                    p.Value = f.Vars(p.Name).Value
+                    p.Value = f.Vars(ParamName(p.Name)).Value
                 Next
             End If
         Catch ex As Exception
             Report(ToTds(ex))
         Finally
+            If dyn Then noCount = savedNoCount
             EndScope(f)
         End Try
     End Sub
@@ -64,7 +66,7 @@ Partial Public Class Engine
             Dim rest = params.Skip(If(params.Count > 1, 2, 1)).ToList()
             Dim stmt = If(params.Count > 0, Conv.ToStr(params(0).Value), "")
             Dim decl = If(params.Count > 1, Conv.ToStr(params(1).Value), "")
-            Dim args = rest.Select(Function(p) New Arg With {.Name = p.Name, .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
+            Dim args = rest.Select(Function(p) New Arg With {.Name = ParamName(p.Name), .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
             Try
                 RunDynamic(stmt, decl, args, FrameKind.Dynamic)
             Catch ex As Exception
@@ -77,7 +79,7 @@ Partial Public Class Engine
         End If
         Dim m = LoadModule(name)
         If m Is Nothing OrElse m.IsFunc Then Throw New TdsException("Could not find stored procedure '" & name & "'.", 2812)
-        Dim cargs = params.Select(Function(p) New Arg With {.Name = p.Name, .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
+        Dim cargs = params.Select(Function(p) New Arg With {.Name = ParamName(p.Name), .Value = p.Value, .IsOutput = p.IsOutput}).ToList()
         Dim status As Object = 0
         Try
             status = RunModule(m, cargs)
@@ -120,7 +122,7 @@ Partial Public Class Engine
             Raw("ROLLBACK")
         End If
         Raw("DISCARD TEMP")
-        cursors.Clear() : handling.Clear()
+        cursors.Clear() : handling.Clear() : saves.Clear()
         noCount = False : fmtOnly = False : browse = False
         rowCount = 0 : lastError = 0 : fetchStatus = -1 : tryDepth = 0 : nestLevel = 0
     End Sub
@@ -155,7 +157,7 @@ Partial Public Class Engine
         "FROM pg_class c JOIN pg_namespace s ON s.oid = c.relnamespace WHERE c.relkind IN ('r','v','p','m','f') " &
         "AND s.nspname NOT IN ('pg_catalog','information_schema','tsql') AND s.nspname NOT LIKE 'pg_toast%' AND (s.nspname NOT LIKE 'pg_temp%' OR s.oid = pg_my_temp_schema()) " &
         "UNION ALL SELECT name::varchar(128) COLLATE tsql.ci, id, type, type, 1::smallint, 0, crdate FROM tsql.procs",
-        "CREATE OR REPLACE FUNCTION public.object_id(p text, t text DEFAULT NULL) RETURNS int LANGUAGE sql STABLE AS $f$ " &
+        "CREATE OR REPLACE FUNCTION public.object_id(p text) RETURNS int LANGUAGE sql STABLE AS $f$ " &
         "SELECT COALESCE((SELECT c.oid::int FROM pg_class c WHERE c.relname IN (x.n, lower(x.n)) AND c.relkind IN ('r','v','p','m','f') AND pg_table_is_visible(c.oid) LIMIT 1), " &
         "(SELECT id FROM tsql.procs WHERE name = lower(x.n))) FROM (SELECT regexp_replace(replace(replace(btrim(p), '[', ''), ']', ''), '^.*\.', '') AS n) x $f$",
         "CREATE OR REPLACE FUNCTION public.objectproperty(i int, p text) RETURNS int LANGUAGE sql STABLE AS $f$ SELECT CASE lower(p) " &
@@ -183,6 +185,13 @@ Partial Public Class Engine
             setupDone.Add(db)
         End SyncLock
     End Sub
+
+    ''' <summary>An RPC parameter's name as T-SQL names it (blanks trimmed, with its @); Nothing if positional.</summary>
+    Private Shared Function ParamName(ByVal n As String) As String
+        If String.IsNullOrWhiteSpace(n) Then Return Nothing
+        n = n.Trim()
+        Return If(n.StartsWith("@"), n, "@" & n)
+    End Function
 
     Private Shared Function BareName(ByVal name As String) As String
         name = name.Replace("[", "").Replace("]", "").Trim()
@@ -292,6 +301,11 @@ Partial Public Class Engine
         Raw("SAVEPOINT tsql_stmt")
         Try
             action()
+        Catch ex As PostgresException When ex.SqlState = "40P01" OrElse ex.SqlState = "40001"
+            ' a deadlock victim's transaction is rolled back whole, as in SQL Server
+            tranCount = 0
+            Raw("ROLLBACK")
+            Throw
         Catch
             Raw("ROLLBACK TO SAVEPOINT tsql_stmt")
             Raw("RELEASE SAVEPOINT tsql_stmt")

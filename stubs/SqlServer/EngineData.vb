@@ -141,7 +141,7 @@ Partial Public Class Engine
         Dim ps = fc.Parameters
         Dim a = Function(i As Integer) EvalLocal(ps(i), f)
         If FuncNames().Contains(name) AndAlso (fc.CallTarget Is Nothing OrElse TypeOf fc.CallTarget Is MultiPartIdentifierCallTarget) Then
-            Dim m = LoadModule(name)
+            Dim m = LoadFunc(name)
             Dim args = ps.Select(Function(p) New Arg With {.Value = EvalLocal(p, f)}).ToList()
             Return RunModule(m, args)
         End If
@@ -179,6 +179,7 @@ Partial Public Class Engine
                     Case "RTRIM" : Return Conv.ToStr(v).TrimEnd(" "c)
                     Case "SPACE" : Return New String(" "c, Math.Max(0, CInt(Conv.ToDec(v))))
                     Case "STR" : Return Str(v, 10, 0)
+                    Case "QUOTENAME" : Return "[" & Conv.ToStr(v).Replace("]", "]]") & "]"
                     Case "ABS" : Return If(Conv.IsFloat(v), CObj(Math.Abs(CDbl(v))), If(TypeOf v Is Decimal, CObj(Math.Abs(CDec(v))), Conv.Coerce(Math.Abs(Conv.ToDec(v)), TType.Parse(If(TypeOf v Is Long, "bigint", "int")))))
                     Case "FLOOR" : If TypeOf v Is Decimal Then Return Math.Floor(CDec(v))
                     Case "CEILING" : If TypeOf v Is Decimal Then Return Math.Ceiling(CDec(v))
@@ -213,6 +214,12 @@ Partial Public Class Engine
                         If Conv.IsNull(v) OrElse Conv.IsNull(x) OrElse Conv.IsNull(y) Then Return DBNull.Value
                         If Conv.ToStr(x) = "" Then Return Conv.ToStr(v)
                         Return Conv.ToStr(v).Replace(Conv.ToStr(x), Conv.ToStr(y), StringComparison.OrdinalIgnoreCase)
+                    Case "STUFF"
+                        Dim v = a(0), st = a(1), ln = a(2), r = a(3)
+                        If Conv.IsNull(v) OrElse Conv.IsNull(st) OrElse Conv.IsNull(ln) Then Return DBNull.Value
+                        Dim sv = Conv.ToStr(v), i = CInt(Conv.ToDec(st)), l = CInt(Conv.ToDec(ln))
+                        If i < 1 OrElse i > sv.Length OrElse l < 0 Then Return DBNull.Value
+                        Return sv.Substring(0, i - 1) & If(Conv.IsNull(r), "", Conv.ToStr(r)) & sv.Substring(Math.Min(sv.Length, i - 1 + l))
                     Case "CHARINDEX"
                         Dim x = a(0), v = a(1)
                         If Conv.IsNull(v) OrElse Conv.IsNull(x) Then Return DBNull.Value
@@ -223,6 +230,15 @@ Partial Public Class Engine
                 End Select
         End Select
         Throw New NotLocal
+    End Function
+
+    Private Function LoadFunc(ByVal name As String) As ModuleDef
+        Dim m = LoadModule(name)
+        If m Is Nothing OrElse Not m.IsFunc Then
+            Forget(BareName(name), True, False)
+            Throw New TdsException("Cannot find either column ""dbo"" or the user-defined function or aggregate ""dbo." & name & """, or the name is ambiguous.", 4121)
+        End If
+        Return m
     End Function
 
     ''' <summary>STR(n, length, decimals): right-justified, '*' when it does not fit.</summary>
@@ -320,7 +336,7 @@ Partial Public Class Engine
                 args = RunQuery("SELECT " & argText, f, extra)(0).Select(Function(v) New Arg With {.Value = v}).ToList()
             End If
             Dim nm = "@__f" & extra.Count
-            Dim md = LoadModule(hit.Groups(1).Value)
+            Dim md = LoadFunc(hit.Groups(1).Value)
             extra(nm) = New Var(nm, md.RetType, RunModule(md, args))
             t = t.Substring(0, hit.Index) & nm & t.Substring(j)
         Loop
@@ -613,6 +629,7 @@ Partial Public Class Engine
             Case "22003" : Return New TdsException("Arithmetic overflow error: " & pe.MessageText, 8115)
             Case "22001" : Return New TdsException("String or binary data would be truncated.", 8152)
             Case "22P02", "22007", "22008" : Return New TdsException("Conversion failed: " & pe.MessageText, 245)
+            Case "21000" : Return New TdsException("Subquery returned more than 1 value. This is not permitted when the subquery follows =, !=, <, <= , >, >= or when the subquery is used as an expression.", 512)
             Case "42P07" : Return New TdsException("There is already an object named '" & q("""(.+?)""") & "' in the database.", 2714)
             Case "42601" : Return New TdsException("Incorrect syntax: " & pe.MessageText, 102)
             Case "42883" : Return New TdsException(pe.MessageText, 195)
