@@ -1,0 +1,91 @@
+Imports System.Data
+Imports Solroza.Banking.CBS.CBSData
+
+' DataCommon's own members on the SQL Server stand-in, from a client's config. Its protected members
+' are reached as the data classes reach them, from a class that inherits it.
+Public Class DataLayerTests
+
+    Private Class Db
+        Inherits DataCommon
+        Public Function Table(ByVal sql As String) As DataTable
+            Return OpenDataTable(sql)
+        End Function
+        Public Function Scalar(ByVal sql As String) As Object
+            Return ExecuteScalar(sql)
+        End Function
+        Public Sub Execute(ByVal sql As String)
+            ExecuteQuery(sql)
+        End Sub
+        Public Sub Save(ByVal dt As DataTable)
+            UpdateDataTable(dt)
+        End Sub
+        ' Runs the statement in a transaction of its own that is committed or rolled back.
+        Public Sub ExecuteInTransaction(ByVal sql As String, ByVal bCommit As Boolean)
+            Dim conn As Common.DbConnection = Nothing
+            Dim tr As Common.DbTransaction = GetTransactionObject(conn)
+            ExecuteQuery(sql, conn, tr)
+            If bCommit Then tr.Commit() Else tr.Rollback()
+            conn.Close()
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub TheBuilderInsertsUpdatesAndDeletesRows()
+        Client.Run(AddressOf BuilderScenario)
+    End Sub
+
+    Private Shared Sub BuilderScenario()
+        Dim db As New Db
+        db.Execute("delete from states where code in (901, 902)")
+        Dim dt As DataTable = db.Table("select * from states where code in (901, 902)")
+        dt.TableName = "states"
+        dt.Rows.Add(901, "North", 1, DBNull.Value, "N")
+        dt.Rows.Add(902, "South", 1, DBNull.Value, "S")
+        db.Save(dt)
+
+        dt = db.Table("select * from states where code in (901, 902) order by code")
+        dt.TableName = "states"
+        dt.Rows(0)("Name") = "North East"
+        dt.Rows(1).Delete()
+        db.Save(dt)
+        Assert.Equal("North East", db.Scalar("select name from states where code = 901"))
+        Assert.Equal(0, CInt(db.Scalar("select count(*) from states where code = 902")))
+    End Sub
+
+    <Fact>
+    Public Sub ARolledBackTransactionLeavesNothingAndACommittedOneStays()
+        Client.Run(AddressOf TransactionScenario)
+    End Sub
+
+    Private Shared Sub TransactionScenario()
+        Dim db As New Db
+        db.Execute("delete from states where code in (903, 904)")
+        db.ExecuteInTransaction("insert into states (code, name) values (903, 'Rolled back')", False)
+        db.ExecuteInTransaction("insert into states (code, name) values (904, 'Committed')", True)
+        Assert.Equal(0, CInt(db.Scalar("select count(*) from states where code = 903")))
+        Assert.Equal("Committed", db.Scalar("select name from states where code = 904"))
+    End Sub
+
+    <Fact>
+    Public Sub TheDailyAutoProcedureTheDataLayerCreatesReturnsTheNextNumber()
+        Client.Run(AddressOf DailyAutoScenario)
+    End Sub
+
+    Private Shared Sub DailyAutoScenario()
+        Dim db As New Db
+        Dim sErr As String = ""
+        ' The data layer creates its procedures only while the bank is in day-end mode.
+        Assert.False(db.CreateGetNextDailyAutoProc(sErr))
+        Assert.Equal("Bank Has To Be In Day-End Mode,To Run This Program.", sErr)
+        db.Execute("update bankparameters set systemlock = 1")
+        Try
+            Assert.True(db.CreateGetNextDailyAutoProc(sErr))
+        Finally
+            db.Execute("update bankparameters set systemlock = 0")
+        End Try
+        ' A branch's first voucher of the day is numbered branch * 100000 + 1, the next ones follow on.
+        Dim iLast As Integer = CInt(db.Scalar("select isnull(max(auto), 0) from dailytransactions where branchcode = 1 and trndate = '14-Dec-2026'"))
+        Assert.Equal(If(iLast = 0, 100001, iLast + 1), New dDailytransactions().GetNextDailyAutoBySP(1, #12/14/2026#))
+    End Sub
+
+End Class
