@@ -19,6 +19,9 @@ Public Class DataLayerTests
         Public Sub Save(ByVal dt As DataTable)
             UpdateDataTable(dt)
         End Sub
+        Public Function GetTransaction(ByRef conn As Common.DbConnection) As Common.DbTransaction
+            Return GetTransactionObject(conn)
+        End Function
         ' Runs the statement in a transaction of its own that is committed or rolled back.
         Public Sub ExecuteInTransaction(ByVal sql As String, ByVal bCommit As Boolean)
             Dim conn As Common.DbConnection = Nothing
@@ -27,7 +30,42 @@ Public Class DataLayerTests
             If bCommit Then tr.Commit() Else tr.Rollback()
             conn.Close()
         End Sub
-    End Class
+    
+    <Fact>
+    Public Sub TheCashierProcedureTheDataLayerCreatesRefusesAWrongKey()
+        Client.Run(AddressOf CashierKeyScenario)
+    End Sub
+
+    Private Shared Sub CashierKeyScenario()
+        Dim db As New Db
+        Dim sErr As String = ""
+        db.Execute("update bankparameters set systemlock = 1")
+        Try
+            Assert.True(db.CreateCashierTransStoredProc(sErr))
+        Finally
+            db.Execute("update bankparameters set systemlock = 0")
+        End Try
+        ' No class of the library calls it: the client calls it as SqlClient does, by name.
+        Dim conn As Common.DbConnection = Nothing
+        Dim tr As Common.DbTransaction = db.GetTransaction(conn)
+        Using cmd As New SqlClient.SqlCommand("lanvovexProc_CashierTransInsert", CType(conn, SqlClient.SqlConnection), CType(tr, SqlClient.SqlTransaction))
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("@pCheckSum", "WRONG KEY")
+            For Each sName As String In Split("@TrnDate @BranchCode @Acno @DepositNumber @CashierNumber @CashierID @TokenID @Amount @C10000 @C5000 @C2000 @C1000 @C500 @C200 @C100 @C50 @C25 @C20 @C10 @C5 @C2 @C1 @Coins @C99 @OptionId @Status @Authorised @EntryNode @ToCashierNo @CurrencyCode @CurrencyRate @CurrencyAmount @CrDr @IsReversed @C250 @Coin1 @Coin2 @Coin5 @Coin10")
+                cmd.Parameters.AddWithValue(sName, DBNull.Value)
+            Next
+            cmd.Parameters.Add("@Auto", SqlDbType.Int).Direction = ParameterDirection.Output
+            cmd.Parameters.Add("@poutErrMsg", SqlDbType.VarChar, 2000).Direction = ParameterDirection.Output
+            cmd.Parameters.Add("@Return", SqlDbType.Int).Direction = ParameterDirection.ReturnValue
+            cmd.ExecuteNonQuery()
+            Assert.Equal(99, cmd.Parameters("@Return").Value)
+            Assert.Equal("Invalid Key", cmd.Parameters("@poutErrMsg").Value)
+        End Using
+        tr.Rollback()
+        conn.Close()
+    End Sub
+
+End Class
 
     <Fact>
     Public Sub TheBuilderInsertsUpdatesAndDeletesRows()
@@ -86,6 +124,41 @@ Public Class DataLayerTests
         ' A branch's first voucher of the day is numbered branch * 100000 + 1, the next ones follow on.
         Dim iLast As Integer = CInt(db.Scalar("select isnull(max(auto), 0) from dailytransactions where branchcode = 1 and trndate = '14-Dec-2026'"))
         Assert.Equal(If(iLast = 0, 100001, iLast + 1), New dDailytransactions().GetNextDailyAutoBySP(1, #12/14/2026#))
+    End Sub
+
+
+    <Fact>
+    Public Sub TheCashierProcedureTheDataLayerCreatesRefusesAWrongKey()
+        Client.Run(AddressOf CashierKeyScenario)
+    End Sub
+
+    Private Shared Sub CashierKeyScenario()
+        Dim db As New Db
+        Dim sErr As String = ""
+        db.Execute("update bankparameters set systemlock = 1")
+        Try
+            Assert.True(db.CreateCashierTransStoredProc(sErr))
+        Finally
+            db.Execute("update bankparameters set systemlock = 0")
+        End Try
+        ' No class of the library calls it: the client calls it as SqlClient does, by name.
+        Dim conn As Common.DbConnection = Nothing
+        Dim tr As Common.DbTransaction = db.GetTransaction(conn)
+        Using cmd As New SqlClient.SqlCommand("lanvovexProc_CashierTransInsert", CType(conn, SqlClient.SqlConnection), CType(tr, SqlClient.SqlTransaction))
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("@pCheckSum", "WRONG KEY")
+            For Each sName As String In Split("@TrnDate @BranchCode @Acno @DepositNumber @CashierNumber @CashierID @TokenID @Amount @C10000 @C5000 @C2000 @C1000 @C500 @C200 @C100 @C50 @C25 @C20 @C10 @C5 @C2 @C1 @Coins @C99 @OptionId @Status @Authorised @EntryNode @ToCashierNo @CurrencyCode @CurrencyRate @CurrencyAmount @CrDr @IsReversed @C250 @Coin1 @Coin2 @Coin5 @Coin10")
+                cmd.Parameters.AddWithValue(sName, DBNull.Value)
+            Next
+            cmd.Parameters.Add("@Auto", SqlDbType.Int).Direction = ParameterDirection.Output
+            cmd.Parameters.Add("@poutErrMsg", SqlDbType.VarChar, 2000).Direction = ParameterDirection.Output
+            cmd.Parameters.Add("@Return", SqlDbType.Int).Direction = ParameterDirection.ReturnValue
+            cmd.ExecuteNonQuery()
+            Assert.Equal(99, cmd.Parameters("@Return").Value)
+            Assert.Equal("Invalid Key", cmd.Parameters("@poutErrMsg").Value)
+        End Using
+        tr.Rollback()
+        conn.Close()
     End Sub
 
 End Class
