@@ -1,0 +1,80 @@
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J05 customer master, run as the client runs it on the SQL Server stand-in: an individual and a
+' corporate customer numbered from the CUSTOMERNUMBER running number, with names, KYC details and a
+' signature, authorised, read back, then renamed with the change written to ChangeHistory.
+Public Class CustomerJobTests
+
+    <Fact>
+    Public Sub CustomersAreCreatedAuthorisedAndRenamedWithHistory()
+        Client.Run(AddressOf CustomerScenario)
+    End Sub
+
+    Private Shared Sub CustomerScenario()
+        For Each baseType As Short In {EnumClass.CustomerTypesEnum.Individual, EnumClass.CustomerTypesEnum.Corporate}
+            Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+            Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = baseType, .CustomerType = baseType - 4S,
+                .BranchCode = 1, .TITLE = "MR", .Name = "ASHA K RAO", .OpenDate = #12/14/2026#, .OperatorID = 1}
+            Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            Dim names As New bCustomerNames With {.Code = no, .FirstName = "ASHA", .MiddleName = "K", .LastName = "RAO"}
+            Assert.True(names.IsValid())
+            Assert.True(names.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            Dim kyc As New bKYCDetails With {.Code = no, .EmployerName = "PORT TRUST", .Assets = 250000D, .NoOfChildren = 2}
+            Assert.True(kyc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            Dim image As Byte() = New Byte(3000) {}
+            For i As Integer = 0 To image.Length - 1 : image(i) = CByte((i * 7 + no) Mod 256) : Next
+            Dim sign As New bCustomerSignatures
+            Assert.True(sign.IsValid(no))
+            sign.CustNo = no : sign.Sign = image : sign.Photo = image.Reverse().ToArray() : sign.Operator_Renamed = 1
+            Assert.True(sign.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
+            sign.Authorised = 1 : sign.Supervisor = 2 : sign.AuthoNode = 3
+            Assert.True(sign.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+
+            Dim check As New bCustomer
+            Assert.True(check.GetRecord(no))
+            Assert.Equal(baseType, check.CustomerBaseType)
+            Assert.Equal("ASHA K RAO", check.Name)
+            Assert.Equal(1S, check.Authorised)
+            Assert.Equal(2, check.Supervisor)
+            Dim kycBack As New bKYCDetails
+            Assert.True(kycBack.GetRecord(no))
+            Assert.Equal("PORT TRUST", kycBack.EmployerName)
+            Assert.Equal(250000D, kycBack.Assets)
+            Dim signBack As New bCustomerSignatures
+            Assert.True(signBack.GetRecord(no))
+            Assert.Equal(1S, signBack.Authorised)
+            Assert.Equal(image, signBack.Sign)
+            Assert.Equal(image.Reverse().ToArray(), signBack.Photo)
+
+            ' Rename: the names under a correction batch write ChangeHistory; the customer row follows.
+            Dim rename As New bCustomerNames
+            Assert.True(rename.GetRecord(no))
+            rename.LastName = "MENON"
+            rename.iBatchID = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
+            Assert.True(rename.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            check.Name = "ASHA K MENON"
+            Assert.True(check.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            Assert.True(check.GetRecord(no))
+            Assert.Equal("ASHA K MENON", check.Name)
+
+            Dim hist As DataTable = New bChangeHistory().GetListByBatchId(rename.iBatchID, 1)
+            Assert.Equal(1, hist.Rows.Count)
+            Assert.Equal("RAO", hist.Rows(0)("OldValue"))
+            Assert.Equal("MENON", hist.Rows(0)("NewValue"))
+        Next
+
+        Dim noMiddle As New bCustomerNames With {.FirstName = "RAVI", .MiddleName = " ", .LastName = "DAS"}
+        Assert.False(noMiddle.IsValid())
+        Assert.Equal(noMiddle.GetBusinessMessage(BusinessCommon.BusinessResource.CustomerResource, "CustMsg0038") & "|", noMiddle.ErrorStr)
+        Dim noCust As New bCustomerSignatures
+        Assert.False(noCust.IsValid(0))
+        Assert.Equal(noCust.GetBusinessMessage(BusinessCommon.BusinessResource.CustomerResource, "CustMsg0117"), noCust.ErrorStr)
+    End Sub
+
+End Class
