@@ -1,0 +1,81 @@
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J34 budget and KPI, J36 CMS collections and J35 passbook/statements, run as the client runs them
+' on the SQL Server stand-in with the database folder's starting data (branch 1, user admin = 1).
+Public Class ReturnsJobTests
+
+    <Fact>
+    Public Sub ABudgetGroupWithTwoHeadsIsBudgetedForAYearAndKPIValuesAreEntered()
+        Client.Run(AddressOf BudgetScenario)
+    End Sub
+
+    Private Shared Sub BudgetScenario()
+        ' A group numbered as the client shows it (GetNextAutoNo), the server numbering the row.
+        Dim group As New bBudgetGroupMaster
+        Dim groupId As Integer = group.GetNextAutoNo()
+        group.BudgetGroupName = "OFFICE EXPENSES" : group.BudgetMainGrpcode = 1 : group.Opr = 1 : group.EntryDate = #12/14/2026#
+        Assert.True(group.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim groupBack As New bBudgetGroupMaster
+        Assert.True(groupBack.GetRecord(groupId))
+        Assert.Equal("OFFICE EXPENSES", groupBack.BudgetGroupName)
+
+        ' Two heads of the group, each budgeted for 2027 at branch 1.
+        Dim heads As New List(Of Integer)
+        For Each item In {Tuple.Create("STATIONERY", 120000D), Tuple.Create("ELECTRICITY", 480000D)}
+            Dim head As New bBudgetMaster
+            Dim headId As Integer = head.GetNextAutoNo()
+            head.BudgetGroupId = groupId : head.BudgetName = item.Item1 : head.Opr = 1 : head.EntryDate = #12/14/2026#
+            Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            heads.Add(headId)
+
+            Dim prop As New bBudgetPraposal
+            prop.BudgetDetailId = prop.GetNextAutoNo()
+            prop.BranchCode = 1 : prop.BudgetYear = 2027 : prop.BudgetId = headId
+            prop.PrevYearBudget = item.Item2 - 20000D : prop.CurrYearApprovedBudget = item.Item2
+            prop.IncreaseDecrease = 20000D : prop.PlusMinus = 0 : prop.IncreaseDecreaseReason = "NEW BRANCH"
+            prop.NextYearEstimatedBudget = item.Item2 + 20000D : prop.Opr = 1 : prop.EntryDate = #12/14/2026#
+            Assert.True(prop.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim list As DataTable = New bBudgetMaster().GetListForBudgetGroup(groupId)
+        Assert.Equal(heads, list.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("BudgetId"))).ToList())
+
+        Dim back As New bBudgetPraposal
+        Assert.True(back.GetRecord(2027, 1, heads(1)))
+        Assert.Equal(480000D, CDec(back.CurrYearApprovedBudget))
+        Assert.Equal(500000D, CDec(back.NextYearEstimatedBudget))
+        Assert.Equal("NEW BRANCH", back.IncreaseDecreaseReason)
+        Assert.False(New bBudgetPraposal().GetRecord(2028, 1, heads(1)))
+
+        ' A deleted head leaves the group's list; the group itself leaves the list of groups.
+        Call New bBudgetMaster().DeleteBudget(heads(0))
+        Assert.Equal(1, New bBudgetMaster().GetListForBudgetGroup(groupId).Rows.Count)
+        Call New bBudgetGroupMaster().DeleteBudgetGroup(groupId)
+        Assert.Equal(0, New bBudgetGroupMaster().GetListByMainGroupcode(1).Select("BudgetGroupId = " & groupId).Length)
+
+        ' A KPI numbered by the data layer, with our and the industry's value for two factors.
+        Dim kpi As New bKPIMst With {.Description = "COST OF DEPOSITS", .Frequency = 4, .IndustryDate = #12/1/2026#,
+                                     .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+        Assert.True(kpi.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(kpi.Code > 0)
+        For factor As Integer = 1 To 2
+            Dim entry As New bKPIEntry With {.KPIMstCode = kpi.Code, .KPIFactor = factor, .Desirable = 1, .Unit = 1,
+                                             .Industryvalue = 5.25D * factor, .Ourvalue = 4.75D * factor,
+                                             .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+            Assert.True(entry.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim value As New bKPIEntry
+        Assert.True(value.GetRecord(kpi.Code, 2))
+        Assert.Equal(9.5D, value.Ourvalue)
+        Assert.Equal(10.5D, value.Industryvalue)
+        Dim kpiBack As New bKPIMst
+        Assert.True(kpiBack.GetRecord(kpi.Code))
+        Assert.Equal("COST OF DEPOSITS", kpiBack.Description)
+
+        ' An indicator that does not exist comes back with the code's own message.
+        Dim missing As New bKPIMst
+        Assert.False(missing.GetRecord(kpi.Code + 1000))
+        Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.ErrorStr)
+    End Sub
+
+End Class
