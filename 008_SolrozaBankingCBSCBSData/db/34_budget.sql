@@ -89,3 +89,104 @@ CREATE TABLE KPIEntry (
   PRIMARY KEY (Code)
 )
 GO
+-- CMS collection agents (bCMSCollAgentMast): the client numbers CollectionAgentCode with AutoNo;
+-- Authorised 1 once passed, Status 9 = rejected/deleted.
+CREATE TABLE CMSCollAgentMst (
+  CollectionAgentCode int NOT NULL,
+  CustomerNumber int,
+  CommissionCreditAcno numeric(18,0),
+  CommissionCurrency varchar(10),
+  Remark varchar(255),
+  OpenDate datetime,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  EntryTime datetime,
+  AuthoNode int,
+  AuthoTime datetime,
+  Authorised smallint,
+  Status smallint,
+  CorrectionOpr int,
+  CorrectionSpr int,
+  PRIMARY KEY (CollectionAgentCode)
+)
+GO
+-- CMS pickup points (bCMSPickupPointMst): the client numbers Code with AutoNo.
+CREATE TABLE CMSPickupPointMst (
+  Code int NOT NULL,
+  Name varchar(100),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  City int,
+  FromTime datetime,
+  ToTime datetime,
+  PickUpCash int,
+  PickUpClg int,
+  PickUpTrf int,
+  ContactName varchar(100),
+  ContactPhone varchar(30),
+  ContactMobile varchar(30),
+  ContactEmail varchar(100),
+  ContactFax varchar(30),
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  EntryTime datetime,
+  AuthoNode int,
+  AuthoTime datetime,
+  Authorised smallint,
+  Status smallint,
+  CorrectionOpr int,
+  CorrectionSpr int,
+  PRIMARY KEY (Code)
+)
+GO
+-- A day's collection of an agent at a pickup point (bCMSDailyCollection); the data layer numbers
+-- BatchID. The *Status columns follow the posting of each kind (dCMSCollectionTrans).
+CREATE TABLE CMSDailyCollection (
+  BatchID int NOT NULL,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  CollAgentCode int,
+  PickupPointCode int,
+  CollDate datetime,
+  CashVouchers int,
+  CashAmount money,
+  CashStatus smallint,
+  ClgVouchers int,
+  ClgAmount money,
+  ClgStatus smallint,
+  TrfVouchers int,
+  TrfAmount money,
+  TrfStatus smallint,
+  OCCVouchers int,
+  OCCAmount money,
+  OCCStatus smallint,
+  Authorised smallint,
+  Status smallint,
+  EntryOpr int,
+  EntrySpr int,
+  EntryNode int,
+  EntryDate datetime,
+  EntryAuthoNode int,
+  EntryAuthoDate datetime,
+  PRIMARY KEY (BatchID)
+)
+GO
+-- Passbook issued for an account (bPassBook): pages, lines printed, last printing.
+CREATE TABLE PassBook (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  PassBookType varchar(10),
+  PassBookIssued smallint,
+  TotalPassBookIssued smallint,
+  PassBookFormat smallint,
+  PassBookPages smallint,
+  CurrentPage smallint,
+  LinesPrinted smallint,
+  LastPrintedDate datetime,
+  PRIMARY KEY (Acno, DepositNumber)
+)
+GO

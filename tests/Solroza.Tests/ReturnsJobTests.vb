@@ -78,4 +78,64 @@ Public Class ReturnsJobTests
         Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.ErrorStr)
     End Sub
 
+    <Fact>
+    Public Sub ACMSAgentAndPickupPointArePassedAndTheirDailyCollectionsEnteredAndAuthorised()
+        Client.Run(AddressOf CollectionScenario)
+    End Sub
+
+    Private Shared Sub CollectionScenario()
+        ' The agent is a corporate customer of the bank (J05).
+        Dim custNo As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = custNo, .CustomerBaseType = EnumClass.CustomerTypesEnum.Corporate,
+            .CustomerType = EnumClass.CustomerTypesEnum.Corporate - 4S, .BranchCode = 1, .Name = "SWIFT COURIERS", .OpenDate = #12/14/2026#, .OperatorID = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim agent As New bCMSCollAgentMast
+        Dim agentNo As Integer = agent.AutoNo()
+        agent.CollectionAgentCode = agentNo : agent.CustomerNumber = custNo : agent.CommissionCurrency = "INR"
+        agent.Remark = "CITY CASH PICKUP" : agent.OpenDate = #12/14/2026# : agent.OperatorId = 1 : agent.EntryNode = 3 : agent.EntryTime = Now
+        Assert.True(agent.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim point As New bCMSPickupPointMst
+        Dim pointNo As Integer = point.AutoNo()
+        point.Code = pointNo : point.Name = "DOCK GATE" : point.Add1 = "PORT ROAD" : point.City = 1 : point.PickUpCash = 1
+        point.ContactName = "R DAS" : point.OperatorId = 1 : point.EntryNode = 3 : point.EntryTime = Now
+        Assert.True(point.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate))
+        Assert.True(New bCMSCollAgentMast().Pass(agentNo, 2, 3, 0))
+        Assert.True(New bCMSPickupPointMst().Pass(pointNo, 2, 3, 0))
+        Dim agentBack As New bCMSCollAgentMast
+        Assert.True(agentBack.GetRecord(agentNo))
+        Assert.Equal(1, agentBack.Authorised)
+        Assert.Equal(custNo, agentBack.CustomerNumber)
+
+        ' Two days' collections: cash, then cash and clearing; both wait for authorisation.
+        Dim batches As New List(Of Integer)
+        For Each day As Date In {#12/14/2026#, #12/15/2026#}
+            Dim coll As New bCMSDailyCollection With {.BranchCode = 1, .CurrencyCode = "inr", .CollAgentCode = agentNo,
+                .PickupPointCode = pointNo, .CollDate = day, .CashVouchers = 4, .CashAmount = 10000D,
+                .EntryOpr = 1, .EntryNode = 3, .EntryDate = #12/14/2026#}
+            If day = #12/15/2026# Then coll.ClgVouchers = 2 : coll.ClgAmount = 7500D
+            Assert.True(coll.IsValid(), coll.ErrorStr)
+            Assert.True(coll.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            batches.Add(coll.BatchID)
+        Next
+        Dim pending = New bCMSDailyCollection().GetUnAuthoEntryList(1).Rows.Cast(Of DataRow).Where(Function(r) CInt(r("CollAgent")) = agentNo)
+        Assert.Equal(batches, pending.Select(Function(r) CInt(r("BatchID"))).ToList())
+        Assert.Equal("SWIFT COURIERS", pending.First()("AgentName"))
+
+        ' The entering operator may not pass his own entry; another passes both.
+        Dim own As New bCMSDailyCollection
+        Assert.False(own.Pass(batches(0), 1, 3))
+        Assert.Equal(own.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0586"), own.ErrorStr)
+        For Each batch As Integer In batches
+            Assert.True(New bCMSDailyCollection().Pass(batch, 2, 4))
+        Next
+        Dim back As New bCMSDailyCollection
+        Assert.True(back.GetRecord(batches(1)))
+        Assert.Equal(1S, back.Authorised)
+        Assert.Equal(2S, back.EntrySpr)
+        Assert.Equal("INR", back.CurrencyCode)
+        Assert.Equal(7500D, back.ClgAmount)
+        Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1).Select("CollAgent = " & agentNo).Length)
+    End Sub
+
 End Class
