@@ -757,7 +757,7 @@ Partial Public Class bGLPL
             bm = New bBranchMaster
             ' Branch codes are collected into one "|" separated list. An empty list returns True
             ' without copying anything.
-            BranchList = GetStrings(bm.GetList(EnumClass.myListOptions.AllRecords, "", 0), "^", "|")
+            BranchList = GetStrings(bm.GetList(EnumClass.myListOptions.Code_Only, "", 0), "^", "|")
             AddUpdateBranchGLPLEntries = True
             If BranchList = "" Then Exit Function
 
@@ -765,9 +765,8 @@ Partial Public Class bGLPL
             b = Split(BranchList, "|")
 
             bg = New bBranchGLPL
-            ' The loop stops at UBound - 1, so the last piece of the split is never processed.
-            ' Example: "1|2|" splits into "1", "2" and "", and only "1" and "2" are visited.
-            For i = 0 To UBound(b) - 1
+            ' GetStrings leaves no trailing "|", so every piece is a branch code: "1|2" visits 1 and 2.
+            For i = 0 To UBound(b)
                 ' Branch 9999 never gets a copy. Val turns a non-numeric piece into 0.
                 If Val(b(i)) <> 9999 Then
                     With bg
