@@ -4385,7 +4385,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum SchemeBaseTypeEnum
-        GlAdvancePL
+        GlAdvancePL = 1
         AbstractAnnuity
         PurwaAnnuity
         SpecialDeposit
