@@ -6486,7 +6486,7 @@ Public Class EnumClass
         bSBcd
         bSuraksha
         bTermloan
-        dorroVan
+        dorroVan = 1
     End Enum
 
     Public Enum enumUserTypes
