@@ -308,3 +308,26 @@ CREATE TABLE LevelDesc (
   PRIMARY KEY (Code, LangId)
 )
 GO
+
+-- Branches barred from posting to a GL/PL head (dGLPL.IsAccessAllowByBranch counts the row of the
+-- voucher's account and branch; the access screen deletes and re-inserts a head's rows).
+CREATE TABLE StopAccountAccessForBranch (
+  AcNo numeric(18,0) NOT NULL,
+  BranchCode int NOT NULL,
+  PRIMARY KEY (AcNo, BranchCode)
+)
+GO
+
+-- Remarks on an account (bRemarks; dRemarks.GetList reads the live ones, status 0 or NULL, of an
+-- account and deposit, which a voucher's account check shows as warnings).
+CREATE TABLE Remarks (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Remarks varchar(255),
+  Type smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

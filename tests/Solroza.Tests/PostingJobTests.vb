@@ -1,0 +1,195 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J07 voucher posting and authorisation, run as the client runs it on the SQL Server stand-in with the
+' database folder's starting data (branch 1 working on 14-Dec-2026, user admin at passing level 9):
+' transfer batches between two GL heads of type 1, entered, passed or rejected as a batch.
+Public Class PostingJobTests
+
+    Private Const DrHead As Double = 9999001000701
+    Private Const CrHead As Double = 9999001000702
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+
+    <Fact>
+    Public Sub ATransferBatchIsPassedAnotherRejectedAndTheBalancesFollow()
+        Client.Run(AddressOf PostingScenario)
+    End Sub
+
+    Private Shared Sub PostingScenario()
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J07 TRANSFER DEBITS")
+        OpenHead(CrHead, "J07 TRANSFER CREDITS")
+        SetPassingLimit(9, 100000D)
+        Dim dr0 As New bGLPL, cr0 As New bGLPL
+        Assert.True(dr0.GetRecord(DrHead))
+        Assert.True(cr0.GetRecord(CrHead))
+
+        Dim passed As Integer = EnterBatch(300D)
+        Dim rejected As Integer = EnterBatch(45D)
+        Dim dr1 As New bGLPL, cr1 As New bGLPL
+        dr1.GetRecord(DrHead) : cr1.GetRecord(CrHead)
+        Assert.Equal(dr0.ShadowDr + 345D, dr1.ShadowDr)
+        Assert.Equal(cr0.ShadowCr + 345D, cr1.ShadowCr)
+        Assert.Equal(cr0.ClearBalance, cr1.ClearBalance)
+
+        ' A voucher of no amount is refused by the code's own check.
+        Dim nil As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 0D)
+        Assert.False(nil.IsValid())
+        Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
+
+        Dim autho As New bDailyTransactions
+        autho.Supervisor = 1
+        autho.AuthorisationNode = 3
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, passed, 1), autho.ErrorStr)
+        autho = New bDailyTransactions
+        autho.Supervisor = 1
+        autho.AuthorisationNode = 3
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, rejected, 1), autho.ErrorStr)
+
+        Dim dr2 As New bGLPL, cr2 As New bGLPL
+        dr2.GetRecord(DrHead) : cr2.GetRecord(CrHead)
+        Assert.Equal(dr0.ClearBalance - 300D, dr2.ClearBalance)
+        Assert.Equal(cr0.ClearBalance + 300D, cr2.ClearBalance)
+        Assert.Equal(dr0.ShadowDr, dr2.ShadowDr)
+        Assert.Equal(cr0.ShadowCr, cr2.ShadowCr)
+        Dim branchCopy As New bBranchGLPL
+        Assert.True(branchCopy.GetRecord(1, CrHead))
+        Assert.Equal(cr2.ClearBalance, branchCopy.ClosingBalance)
+    End Sub
+
+    <Fact>
+    Public Sub AVoucherOnALockedBranchIsRefused()
+        Client.Run(AddressOf LockedBranchScenario)
+    End Sub
+
+    Private Shared Sub LockedBranchScenario()
+        SetBranchLock(1)
+        Try
+            Dim v As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+            Assert.False(v.IsValid())
+            Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0015") & "|", v.ErrorStr)
+        Finally
+            SetBranchLock(0)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AVoucherDatedOtherThanTheWorkingDateIsRefused()
+        Client.Run(AddressOf OtherDateScenario)
+    End Sub
+
+    Private Shared Sub OtherDateScenario()
+        Dim v As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+        v.TrnDate = WorkingDate.AddDays(1)
+        Assert.False(v.IsValid())
+        Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", v.ErrorStr)
+    End Sub
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+            Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
+            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
+            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row with the
+    ' branch copies.
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts
+        ac.AcNo = acno
+        ac.BranchCode = 1
+        ac.AcType = 1
+        ac.BaseType = 1
+        ac.CurrencyCode = "INR"
+        ac.Name = name
+        ac.OpeningDate = WorkingDate
+        ac.ProcessOver = 1
+        ac.BalanceVisibleLevel = "0"
+        ac.AllowAccessFromOtherBranch = 1
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Dim codes As New bAccountCodes
+        codes.Acno = acno
+        codes.BranchCode = 1
+        Assert.True(codes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno
+        head.BranchCode = 1
+        head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' The passing level's transfer and cash limits for branch 1's grade, entered or updated.
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        ' Passing levels are kept per branch grade (grade 0 is stored as no grade), so branch 1 gets grade 1.
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level
+        pl.BranchGrade = CShort(Val(branch.BranchGrade))
+        pl.CurrencyCode = "INR"
+        pl.CreditCash = limit
+        pl.CreditTransfer = limit
+        pl.DebitCash = limit
+        pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
+    Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
+        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Assert.NotEqual(0, dr.ScrollID)
+        Return dr.ScrollID
+    End Function
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Dim v As New bDailyTransactions
+        v.TrnProcessType = EnumClass.TransProcessEnum.Entry
+        v.BranchCode = 1
+        v.TrnDate = WorkingDate
+        v.AcNo = acno
+        v.CrDr = crdr
+        v.Amount = amount
+        v.TrnType = 3
+        v.VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer
+        v.VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher)
+        v.CurrencyCode = "INR"
+        v.Particulars = "J07 TRANSFER"
+        v.OperatorID = 1
+        v.EntryNode = 3
+        Return v
+    End Function
+
+    Private Shared Sub SetBranchLock(ByVal value As Short)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        branch.SystemLock = value
+        Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+End Class
