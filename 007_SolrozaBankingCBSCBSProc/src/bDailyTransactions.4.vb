@@ -364,9 +364,10 @@ Partial Public Class bDailyTransactions
 #End Region
 
     ''' <summary>
-    ''' Picks the scroll series from CrDr: 1 CashOut, 2 CashIn, 4 SwitchOut, 5 SwitchIn, 3 or 6
-    ''' Transfer. Any other value, including non-numeric text (Val gives 0), leaves ScrollID
-    ''' unchanged. A non-zero ScrollID is never replaced.
+    ''' Picks the scroll series from CrDr as the posting procedure does: 1 cash credit, 2 clearing
+    ''' credit, 4 cash debit, 5 clearing debit, 3 or 6 transfer. Any other value, including
+    ''' non-numeric text (Val gives 0), leaves ScrollID unchanged. A non-zero ScrollID is never
+    ''' replaced.
     ''' </summary>
     Private Sub AssignScrollID()
         Dim rs As Solroza.Banking.CBS.CBSData.dRunningNumbers = New Solroza.Banking.CBS.CBSData.dRunningNumbers
@@ -374,15 +375,15 @@ Partial Public Class bDailyTransactions
             rs = New Solroza.Banking.CBS.CBSData.dRunningNumbers
             Select Case Val(mvarCrDr)
                 Case 1
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CashOut)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CRCashScroll)
                 Case 2
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CashIn)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.CRClgScroll)
                 Case 4
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.SwitchOut)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.DRCashScroll)
                 Case 5
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.SwitchIn)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.DRClgScroll)
                 Case 3, 6
-                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.Transfer)
+                    If mvarScrollID = 0 Then mvarScrollID = rs.NextNumber(Enums.EnumClass.RunningNumbersEnum.TrfBatchNo)
             End Select
             ' A TD batch number is assigned when none exists, except for Pigmy-module entries
             ' whose voucher type is not PigmyTrans.
