@@ -331,3 +331,58 @@ CREATE TABLE Remarks (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Remittance details of a voucher (bTrnRemitDetails: draft, pay order and pointer vouchers; the
+-- posting procedure writes Auto..Commission for a passed pointer voucher). GetTrnLstForTransferByScroll
+-- reads it for every voucher of a scroll; key (Auto, TrnDate, BranchCode) as the voucher's.
+CREATE TABLE TrnRemitDetails (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  SubTrCode varchar(5),
+  RemBankCode smallint,
+  RemBranchCode int,
+  ScheduleType varchar(10),
+  ScheduleNumber numeric(18,0),
+  Favouring varchar(100),
+  BCRemarks varchar(255),
+  AdviceNumber numeric(18,0),
+  AdviceDate datetime,
+  ProtectionNumber int,
+  COTNumber int,
+  Commission money,
+  Exchange money,
+  InstrumentFrom numeric(18,0),
+  CrossMarking smallint,
+  RemmiterName varchar(100),
+  AuthoriseSign1 int,
+  AuthoriseSign2 int,
+  DraftDetailCode numeric(18,0),
+  PrintStatus smallint,
+  PrintedBy int,
+  PrintedFromNode smallint,
+  InstrumentNumber int,
+  InstrumentAlpha varchar(6),
+  InstrumentStatus smallint,
+  DupInstrumentNumber int,
+  DupInstrumentAlpha varchar(6),
+  DupInstrumentStatus smallint,
+  IsForConstituentBank tinyint,
+  RemConstituentBankCode int,
+  RemConstituentBranchCode int,
+  CommPattern varchar(20),
+  ExchPattern varchar(20),
+  DDPANNo varchar(20),
+  CommSubPattern varchar(20),
+  ExchSubPattern varchar(20),
+  RePrintReason smallint,
+  InstrDetPending smallint,
+  IsMas tinyint,
+  Cyphercode int,
+  ModuleType int,
+  MTAcno numeric(18,0),
+  PaymentDate datetime,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
