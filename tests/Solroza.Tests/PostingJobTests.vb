@@ -179,6 +179,8 @@ Public Class PostingJobTests
         v.VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer
         v.VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher)
         v.CurrencyCode = "INR"
+        v.CurrencyRate = 1
+        v.CurrencyAmount = amount
         v.Particulars = "J07 TRANSFER"
         v.OperatorID = 1
         v.EntryNode = 3
