@@ -61,7 +61,7 @@ Friend Class TdsSink
                                     Dim status = If(tnum = 0, &H4, 0) Or If(c.IsKey, &H8, 0) Or If(c.IsHidden, &H10, 0)
                                     Dim diff = tnum > 0 AndAlso Not String.IsNullOrEmpty(c.BaseColumn) AndAlso c.BaseColumn <> c.Name
                                     If diff Then status = status Or &H20
-                                    b.Write(CByte(i + 1)) : b.Write(CByte(tnum)) : b.Write(CByte(status))
+                                    b.Write(CByte((i + 1) And &HFF)) : b.Write(CByte(tnum)) : b.Write(CByte(status))
                                     If diff Then TdsOut.WriteB(b, c.BaseColumn)
                                 Next
                             End Sub)
