@@ -757,7 +757,7 @@ Partial Public Class bGLPL
             bm = New bBranchMaster
             ' Branch codes are collected into one "|" separated list. An empty list returns True
             ' without copying anything.
-            BranchList = GetStrings(bm.GetList(EnumClass.myListOptions.AllRecords, "", 0), "^", "|")
+            BranchList = GetStrings(bm.GetList(EnumClass.myListOptions.Code_Only, "", 0), "^", "|")
             AddUpdateBranchGLPLEntries = True
             If BranchList = "" Then Exit Function
 
