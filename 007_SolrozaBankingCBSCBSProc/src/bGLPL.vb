@@ -765,9 +765,8 @@ Partial Public Class bGLPL
             b = Split(BranchList, "|")
 
             bg = New bBranchGLPL
-            ' The loop stops at UBound - 1, so the last piece of the split is never processed.
-            ' Example: "1|2|" splits into "1", "2" and "", and only "1" and "2" are visited.
-            For i = 0 To UBound(b) - 1
+            ' GetStrings leaves no trailing "|", so every piece of the split is a branch.
+            For i = 0 To UBound(b)
                 ' Branch 9999 never gets a copy. Val turns a non-numeric piece into 0.
                 If Val(b(i)) <> 9999 Then
                     With bg
