@@ -1,0 +1,108 @@
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+Imports Solroza.Banking.CBS.Enums.EnumClass
+
+' J03 currency and rates and J04 chart of accounts, run as the client runs them on the SQL Server
+' stand-in with the database folder's starting data (INR base currency, account types 1 GL, 2 PL,
+' 10 SB, branch 1). Each save first reads the record, so a second run updates what the first made.
+Public Class ChartJobTests
+
+    <Fact>
+    Public Sub J03_SecondCurrenciesWithRatesAndPatternAreReadBack()
+        Client.Run(AddressOf CurrencyScenario)
+    End Sub
+
+    Private Shared Sub CurrencyScenario()
+        For Each c In {New With {.Code = "USD", .Num = 840S, .Name = "US DOLLAR", .Rate = 83.5D},
+                       New With {.Code = "EUR", .Num = 978S, .Name = "EURO", .Rate = 90.25D}}
+            Dim cur As New bCurrency
+            Dim mode = If(cur.GetRecord(c.Code), DataUpdateEnum.Update, DataUpdateEnum.Insert)
+            cur.Code = c.Code : cur.NumCode = c.Num : cur.Name = c.Name : cur.ShortName = c.Code
+            cur.FracName = "CENTS" : cur.InterestDays = 360 : cur.IsLive = 1 : cur.RateRoundOff = 0.01D
+            cur.NotRate = c.Rate : cur.CableRate = c.Rate : cur.BuyingRate = c.Rate - 0.5D : cur.SellingRate = c.Rate + 0.5D
+            cur.TransferBuyingRate = c.Rate - 0.25D : cur.TransferSellingRate = c.Rate + 0.25D
+            Assert.True(cur.InsertUpdateRecord(mode))
+
+            Dim back As New bCurrency
+            Assert.True(back.GetRecord(c.Code))
+            Assert.Equal(c.Name, back.Name)
+            Assert.Equal(c.Rate - 0.5D, back.BuyingRate)
+            Assert.Equal(0S, back.IsBaseCurrency)
+        Next
+        Assert.True(New bCurrency().CheckBaseCurrency("INR"))
+
+        Dim sMsg As String = ""
+        Dim rates As New bCurrencyRateParameter
+        Assert.True(rates.UpdateCurrencyRate("USD^83.0^84.0^82.0^85.0|EUR^89.75^90.75^88.0^92.0", sMsg, 3, 1, 1, #12/14/2026#, 0))
+        Dim sheet As DataTable = rates.GetCurrencyRate()
+        Assert.Equal(84D, CDec(sheet.Select("Currency = 'USD'")(0)("SellingRate")))
+        Assert.Equal(88D, CDec(sheet.Select("Currency = 'EUR'")(0)("MinRate")))
+        Assert.True(rates.ValidateRate("USD", 84.5))
+        ' A rate outside the currency's band is refused.
+        Assert.False(rates.ValidateRate("USD", 90))
+
+        Dim pattern As New bMoneyExRatePattern
+        Assert.True(pattern.UpdateCurrencyRatePattern(1, "RETAIL", "USD^0.5^0.4^0.3^0.2|EUR^0.6^0.5^0.4^0.3", sMsg, 3, 1, 1, #12/14/2026#, 0))
+        Dim rows As DataTable = pattern.GetCurrencyRatePattern(1)
+        Assert.Equal("RETAIL", rows.Select("Currency = 'USD'")(0)("Name"))
+        Assert.Equal(0.3D, CDec(rows.Select("Currency = 'EUR'")(0)("SellVarianceMinus")))
+        ' The currency-conversion voucher (bTrnCurrencyConversion) needs posting: not part of this test.
+    End Sub
+
+    <Fact>
+    Public Sub J04_HeadsSavingsTypeAndTransactionCodesAreReadBack()
+        Client.Run(AddressOf ChartScenario)
+    End Sub
+
+    ' Account numbers BBBB TTT NNNNNN: 1001000001 cash GL head, 1002000001 interest PL head of branch 1.
+    Private Const CashGL As Double = 1001000001, InterestPL As Double = 1002000001
+
+    Private Shared Sub ChartScenario()
+        For Each h In {New With {.AcNo = CashGL, .Nature = CShort(GLPLAccountNatureEnum.Asset)},
+                       New With {.AcNo = InterestPL, .Nature = CShort(GLPLAccountNatureEnum.Liability)}}
+            Dim head As New bGLPL
+            Dim mode = If(head.GetRecord(h.AcNo), DataUpdateEnum.Update, DataUpdateEnum.Insert)
+            head.AcNo = h.AcNo : head.BranchCode = 1 : head.AccountNature = h.Nature : head.TrnAllow = 1 : head.BalanceAllow = 1
+            head.IsNewGLPLEntry_UPdate = True : head.Operator_Renamed = 1 : head.NodeId = 3
+            Assert.True(head.InsertUpdateRecord(mode))
+            Dim back As New bGLPL
+            Assert.True(back.GetRecord(h.AcNo))
+            Assert.Equal(h.Nature, back.AccountNature)
+            Assert.True(New bBranchGLPL().GetRecord(1, h.AcNo))
+        Next
+
+        Dim sb As New bAccountType
+        Assert.True(sb.GetRecord(10, "INR"))
+        Assert.Equal("SB", sb.AlphaCode)
+        Assert.Equal(2S, sb.BaseType)
+
+        Dim br As New bAccountTypeBr
+        Dim exists As Boolean = br.GetRecord(10, 1, "INR")
+        br.Code = 10 : br.BranchCode = 1 : br.CurrencyCode = "INR"
+        br.MinCreditInterestRate = 3D : br.MaxCreditInterestRate = 6D : br.CreditInterestRate = 4D
+        br.AddEdit = If(exists, AcAddEditEnum.Modify, AcAddEditEnum.Add) : br.LastCorrectionOpr = 1 : br.CorrectedNode = 3
+        Assert.True(br.IsValid())
+        Assert.True(br.InsertUpdateRecord(If(exists, DataUpdateEnum.Update, DataUpdateEnum.Insert)))
+        Dim brBack As New bAccountTypeBr
+        Assert.True(brBack.GetRecord(10, 1, "INR"))
+        Assert.Equal(4D, brBack.CreditInterestRate)
+        Assert.Equal(6D, brBack.MaxCreditInterestRate)
+
+        ' A maximum interest rate without a minimum is refused with the code's own message.
+        Dim bad As New bAccountTypeBr With {.Code = 10, .BranchCode = 1, .CurrencyCode = "INR", .MaxCreditInterestRate = 6D}
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0121") & "|", bad.ErrorStr)
+
+        For Each t In {New With {.Code = 33S, .Name = "INTEREST RECEIVABLE"}, New With {.Code = 34S, .Name = "INTEREST PAYABLE"}}
+            Dim trn As New bTransactionType
+            Dim mode = If(trn.GetRecord(t.Code), DataUpdateEnum.Update, DataUpdateEnum.Insert)
+            trn.Code = t.Code : trn.Name = t.Name : trn.Transfer = 1
+            Assert.True(trn.InsertUpdateRecord(mode))
+            Dim back As New bTransactionType
+            Assert.True(back.GetRecord(t.Code))
+            Assert.Equal(t.Name, back.Name)
+            Assert.Equal(0S, back.Cash)
+        Next
+    End Sub
+
+End Class
