@@ -68,6 +68,7 @@ Public Class ChartJobTests
             Dim back As New bGLPL
             Assert.True(back.GetRecord(h.AcNo))
             Assert.Equal(h.Nature, back.AccountNature)
+            Assert.Equal(1, back.TrnAllow)
             Assert.True(New bBranchGLPL().GetRecord(1, h.AcNo))
         Next
 
