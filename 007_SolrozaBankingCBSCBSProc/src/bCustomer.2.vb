@@ -14,6 +14,7 @@ Partial Public Class bCustomer
     Private Sub FillRs()
         If rsMain.Rows.Count > 0 Then
             With rsMain
+                .Rows(0).Item("Code") = Code
                 .Rows(0).Item("BaseType") = IIf(Me.CustomerBaseType = False, DBNull.Value, Me.CustomerBaseType)
                 .Rows(0).Item("CustomerType") = IIf(CustomerType = SQLNull.Int16 Or 0, DBNull.Value, CustomerType)
                 .Rows(0).Item("BranchCode") = IIf(BranchCode = SQLNull.Int16 Or 0, DBNull.Value, BranchCode)
