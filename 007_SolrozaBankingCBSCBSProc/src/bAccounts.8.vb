@@ -422,7 +422,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
 
             Dim MyRecord As New CBSData.dCustomer
             With MyRecord
-                TempData2 = .GetRecord(lgCustNo, vbNullString)
+                TempData2 = .GetRecord(lgCustNo)
             End With
 
             If TempData2.Rows.Count <> 0 Then
