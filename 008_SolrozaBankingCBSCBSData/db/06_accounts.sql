@@ -281,6 +281,7 @@ CREATE TABLE Nominees (
   PhoneNo varchar(30),
   AuthoPerson varchar(50),
   AuthoPersonRelation smallint,
+  CreatedOn datetime,
   Auto int NOT NULL,
   PRIMARY KEY (BranchCode, Auto)
 )
