@@ -419,13 +419,13 @@ Partial Public Class bCustomer
     End Function
 
     ''' <summary>
-    ''' Authorises customer pCustNo: Authorised and Supervisor are written to its row.
-    ''' False when the customer is not found.
+    ''' Authorises customer pCustNo: Authorised 0 (authorised, as dCustomer.IsCustomerAuthorised and the
+    ''' data layer's queries read it) and Supervisor are written to its row. False when the customer is not found.
     ''' </summary>
     Public Function Pass(ByVal pCustNo As Integer, ByVal AuthOption As AuthoIDEnum, ByVal pSupervisor As Integer, ByVal pAuthoNode As Integer, ByVal pDate As Object) As Boolean
         Try
             If GetRecord(pCustNo) Then
-                rsMain.Rows(0).Item("Authorised") = AuthorisedEnum.AUTHORISED
+                rsMain.Rows(0).Item("Authorised") = 0
                 rsMain.Rows(0).Item("Supervisor") = pSupervisor
                 Pass = New CBSData.dCustomer().InsertUpdateRecord(rsMain)
             End If
