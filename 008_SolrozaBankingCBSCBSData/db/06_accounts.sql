@@ -767,3 +767,26 @@ GO
 -- Read with the bank's drawing-power settings (dBankParameters.GetDPChekingDetails).
 ALTER TABLE BankParameters ADD DPChkStockRenewal tinyint
 GO
+
+-- Charges per branch grade and account type (bBrGradeAcTypeCharges; read when an account is passed,
+-- dChargeCalc.GetAcNoBrGradeAcTypeChg, for its opening charge).
+CREATE TABLE BrGradeAcTypeCharges (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchGrade varchar(10),
+  AcType smallint,
+  ChargesNo smallint,
+  CurrencyCode varchar(10),
+  PatternNo int,
+  DefPatternNo int,
+  Frequency smallint,
+  LastApplDate datetime,
+  AppliedUpToDt datetime,
+  PLAcNo numeric(18,0),
+  Operator int,
+  Supervisor int,
+  IsAuthorised smallint,
+  AuthorisationDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
