@@ -5251,7 +5251,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum UserAuthoEnum
-        Authorised
+        Authorised = 1
     End Enum
 
     Public Enum UserIndicator
