@@ -6483,8 +6483,8 @@ Public Class EnumClass
         bCurrent
         bOtherdeposit
         bPL
-        bSBcd
-        bSuraksha
+        bSBcd = 2
+        bSuraksha = 7
         bTermloan
         dorroVan
     End Enum
