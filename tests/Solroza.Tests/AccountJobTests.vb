@@ -3,8 +3,8 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J06 account opening, run as the client runs it on the SQL Server stand-in: two authorised
 ' customers, an SB account (type 10) for the first with the second as joint holder and a nominee,
-' passed by a second user, read back with balance 0; a second account; a joint holder who is the
-' account's own customer refused.
+' passed by a second user, read back with balance 0; a second account, then frozen for 500; a joint
+' holder who is the account's own customer refused.
 Public Class AccountJobTests
 
     <Fact>
@@ -38,10 +38,13 @@ Public Class AccountJobTests
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, 10)
         ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.CustomerNumber = custNo : ac.Name = name
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = custNo : ac.Name = name
         ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
         ac.AccountMaster.Joint = If(jointCustNo = 0, 0S, 1S)
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         If jointCustNo <> 0 Then
             ac.JointNames.Add(1, ac.AcNo, "JOINT HOLDER", #1/1/1980#, 0, jointCustNo, 0)
             Assert.True(ac.SaveJointNames(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
@@ -69,11 +72,23 @@ Public Class AccountJobTests
         Assert.Equal(0S, check.Authorised)
         Assert.Equal(cust, check.CustomerNumber)
         Assert.Equal(10S, check.AcType)
+        Assert.Equal(2S, check.BaseType)
         Assert.Equal(0D, check.AccountMaster.ClearBalance)
         Assert.True(check.GetJointRecords(EnumClass.AccountGetOptionsEnum.AccountGetAuthorise, first.AcNo, 0))
         Assert.Equal(joint, check.JointNames.Item(1).CustNo)
         Assert.True(check.GetNomineesRecords(EnumClass.AccountGetOptionsEnum.AccountGetAuthorise, first.AcNo, 0))
         Assert.Equal("NOMINEE ONE", check.Nominees.Item(1).Name)
+
+        ' A freeze of 500 on the second account, entered by admin and passed by the checker.
+        Dim freeze As New bAccountFreez With {.AcNo = CLng(second.AcNo), .FreezingInd = 1, .FreezingAmount = 500D,
+            .FreezDate = #12/14/2026#, .FreezReason = "COURT ORDER", .FreezOperator = 1, .FreezEntryNode = 3, .Freezbranchcode = 1,
+            .Status = EnumClass.AcFreezEnum.FreezeAc}
+        Assert.True(freeze.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(freeze.PassRejectFreez(EnumClass.TransactionPassRejectEnum.Pass, freeze.Auto, supervisor, 3), freeze.ErrorStr)
+        Dim frozen As New bAccounts
+        Assert.True(frozen.GetRecord(second.AcNo))
+        Assert.Equal(EnumClass.AccountStatusEnum.Frozen, frozen.Status)
+        Assert.Equal(500D, frozen.AccountMaster.FreezingAmount)
 
         ' The account's own customer can't be its joint holder.
         second.JointNames.Add(1, second.AcNo, "ASHA RAO", #1/1/1980#, 0, cust, 0)
