@@ -12,6 +12,21 @@ Public Class AccountJobTests
         Client.Run(AddressOf AccountScenario)
     End Sub
 
+    <Fact>
+    Public Sub AnAccountIsNotPassedByWhoEnteredIt()
+        Client.Run(AddressOf MakerCheckerScenario)
+    End Sub
+
+    Private Shared Sub MakerCheckerScenario()
+        Dim ac As bAccounts = OpenSb(NewCustomer("MEERA DAS"), "MEERA DAS", 0)
+        Dim pass As New bAccounts With {.Supervisor = 1, .AuthoNode = 3}
+        Assert.False(pass.Pass(ac.AcNo))
+        Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0073") & "|", pass.ErrorStr)
+        Dim check As New bAccounts
+        Assert.True(check.GetRecord(ac.AcNo))
+        Assert.Equal(1S, check.Authorised)
+    End Sub
+
     Private Shared Function NewCustomer(ByVal name As String) As Integer
         Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
