@@ -13,7 +13,7 @@ Public Class AccountJobTests
     End Sub
 
     <Fact>
-    Public Sub AnAccountIsNotPassedByWhoEnteredIt()
+    Public Sub AnAccountIsNotPassedByWhoEnteredItNorLienedUnpassed()
         Client.Run(AddressOf MakerCheckerScenario)
     End Sub
 
@@ -25,6 +25,10 @@ Public Class AccountJobTests
         Dim check As New bAccounts
         Assert.True(check.GetRecord(ac.AcNo))
         Assert.Equal(1S, check.Authorised)
+        ' Nor does it take a lien before it is passed.
+        Dim lien As New bLien With {.BranchCode = 1, .AcNo = ac.AcNo, .Amount = 100D}
+        Assert.False(lien.IsValid())
+        Assert.Equal(lien.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1008") & "|", lien.ErrorStr)
     End Sub
 
     Private Shared Function NewCustomer(ByVal name As String) As Integer
