@@ -281,6 +281,7 @@ CREATE TABLE Nominees (
   PhoneNo varchar(30),
   AuthoPerson varchar(50),
   AuthoPersonRelation smallint,
+  CreatedOn datetime,
   Auto int NOT NULL,
   PRIMARY KEY (BranchCode, Auto)
 )
@@ -765,4 +766,27 @@ GO
 
 -- Read with the bank's drawing-power settings (dBankParameters.GetDPChekingDetails).
 ALTER TABLE BankParameters ADD DPChkStockRenewal tinyint
+GO
+
+-- Charges per branch grade and account type (bBrGradeAcTypeCharges; read when an account is passed,
+-- dChargeCalc.GetAcNoBrGradeAcTypeChg, for its opening charge).
+CREATE TABLE BrGradeAcTypeCharges (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchGrade varchar(10),
+  AcType smallint,
+  ChargesNo smallint,
+  CurrencyCode varchar(10),
+  PatternNo int,
+  DefPatternNo int,
+  Frequency smallint,
+  LastApplDate datetime,
+  AppliedUpToDt datetime,
+  PLAcNo numeric(18,0),
+  Operator int,
+  Supervisor int,
+  IsAuthorised smallint,
+  AuthorisationDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
 GO
