@@ -40,7 +40,7 @@ Public Class CustomerJobTests
             Assert.True(check.GetRecord(no))
             Assert.Equal(baseType, check.CustomerBaseType)
             Assert.Equal("ASHA K RAO", check.Name)
-            Assert.Equal(1S, check.Authorised)
+            Assert.True(New Solroza.Banking.CBS.CBSData.dCustomer().IsCustomerAuthorised(no))
             Assert.Equal(2, check.Supervisor)
             Dim kycBack As New bKYCDetails
             Assert.True(kycBack.GetRecord(no))
