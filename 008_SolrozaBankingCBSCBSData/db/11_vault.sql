@@ -1,0 +1,123 @@
+-- Vaults (J09): vault types, vault master, vault operations, vault balances and vault transactions.
+-- Plain SQL Server DDL; columns and types as dVaultType/bVaultType, dVaultMaster/bVaultMaster,
+-- dVaultBalances/bVaultBalances and dVaultTransactions/bVaultTransactions name them.
+-- Batches are split on lines holding just GO.
+
+-- Vault types: one row per language under the same VaultType number (dVaultType.InsertUpdateRecord
+-- numbers it with GetNextAutoNo or takes the caller's number for a translation); saved through
+-- UpdateDataTable, so the key is the number with its language.
+CREATE TABLE VaultType (
+  VaultType int NOT NULL,
+  BaseType int,
+  Description varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (VaultType, LangId)
+)
+GO
+
+-- Vaults: Code from GetNextAutoNo('VaultMaster', 'Code'); Status 9 marks a deleted vault.
+CREATE TABLE VaultMaster (
+  Code int NOT NULL,
+  VaultType int,
+  VaultBaseType smallint,
+  CurrencyCode varchar(10),
+  BranchCode int,
+  GLAcNo numeric(18,0),
+  Status smallint,
+  EntryDate datetime,
+  EntryOpr int,
+  EntryNode int,
+  Authorised smallint,
+  Supervisor int,
+  OperationEntryDate datetime,
+  Operationmode smallint,
+  OperationOpr int,
+  OperationSpr int,
+  PRIMARY KEY (Code)
+)
+GO
+
+-- Passed vault operations: dVaultMaster.InsertIntoVaultOperation inserts without a column list,
+-- in this order (vault, branch, mode, date, operator, supervisor); the code names no column.
+CREATE TABLE VaultOperation (
+  VaultCode int,
+  BranchCode int,
+  Operationmode smallint,
+  OperationEntryDate datetime,
+  EntryOpr int,
+  Supervisor int
+)
+GO
+
+-- One balance row per vault with its notes and coins, today's (C*) and the previous day's (P*).
+CREATE TABLE VaultBalances (
+  VaultCode int NOT NULL,
+  BalanceDate datetime,
+  OpeningBalance money,
+  Receipt int,
+  Credit money,
+  Payment int,
+  Debit money,
+  ClosingBalance money,
+  C10000 int, C5000 int, C2000 int, C1000 int, C500 int, C200 int, C100 int,
+  C50 int, C25 int, C20 int, C10 int, C5 int, C2 int, C1 int,
+  Coins money,
+  POpeningBalance money,
+  PClosingBalance money,
+  PDate datetime,
+  P10000 int, P5000 int, P2000 int, P1000 int, P500 int, P200 int, P100 int,
+  P50 int, P25 int, P20 int, P10 int, P5 int, P2 int, P1 int,
+  PCoins money,
+  C250 int, Coin1 int, Coin2 int, Coin5 int, Coin10 int,
+  P250 int, PCoin1 int, PCoin2 int, PCoin5 int, PCoin10 int,
+  PRIMARY KEY (VaultCode)
+)
+GO
+
+-- Vault transactions: Auto numbered per branch and date (dVaultTransactions.GetNextVaultTrnAuto).
+CREATE TABLE VaultTransactions (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0),
+  UserID int,
+  VaultCode int,
+  ScrollId int,
+  TDBatchNumber int,
+  Amount money,
+  C10000 int, C5000 int, C2000 int, C1000 int, C500 int, C200 int, C100 int,
+  C50 int, C25 int, C20 int, C10 int, C5 int, C2 int, C1 int,
+  Coins money,
+  C250 int, Coin1 int, Coin2 int, Coin5 int, Coin10 int,
+  OptionId smallint,
+  DailyAuto int,
+  Status smallint,
+  Authorised smallint,
+  EntryNode int,
+  ToVaultCode int,
+  RecdByVault smallint,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(18,6),
+  CurrencyAmount money,
+  C99 int,
+  IsReversed smallint,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
+
+-- Field numbers bChangeHistory.GetFieldCode looks up for the fields bVaultType and bVaultMaster log
+-- (tables 642 VaultType and 519 VaultMaster stand in tableList).
+INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, FieldDescription, TableName, TableType) VALUES
+  (642, 0, 'VaultType', 0, 'VaultType', 'VaultType', 2),
+  (642, 1, 'BaseType', 0, 'BaseType', 'VaultType', 2),
+  (642, 2, 'Description', 0, 'Description', 'VaultType', 2),
+  (642, 3, 'LangId', 0, 'LangId', 'VaultType', 2),
+  (519, 0, 'VaultType', 0, 'VaultType', 'VaultMaster', 2),
+  (519, 1, 'VaultBaseType', 0, 'VaultBaseType', 'VaultMaster', 2),
+  (519, 2, 'CurrencyCode', 0, 'CurrencyCode', 'VaultMaster', 2),
+  (519, 3, 'BranchCode', 0, 'BranchCode', 'VaultMaster', 2),
+  (519, 4, 'GLAcNo', 0, 'GLAcNo', 'VaultMaster', 2),
+  (519, 5, 'EntryDate', 0, 'EntryDate', 'VaultMaster', 2),
+  (519, 6, 'EntryOpr', 0, 'EntryOpr', 'VaultMaster', 2),
+  (519, 7, 'EntryNode', 0, 'EntryNode', 'VaultMaster', 2)
+GO
