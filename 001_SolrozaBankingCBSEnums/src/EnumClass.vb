@@ -4385,7 +4385,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum SchemeBaseTypeEnum
-        GlAdvancePL
+        GlAdvancePL = 1
         AbstractAnnuity
         PurwaAnnuity
         SpecialDeposit
@@ -6486,7 +6486,7 @@ Public Class EnumClass
         bSBcd
         bSuraksha
         bTermloan
-        dorroVan
+        dorroVan = 1
     End Enum
 
     Public Enum enumUserTypes
