@@ -6,9 +6,12 @@ Imports Solroza.Banking.CBS.Enums
 ' J09 vaults, run as the client runs it on the SQL Server stand-in: an in-circulation and a storage
 ' vault type and vault for branch 1, passed by a second user (not by their maker), opening balances
 ' with notes, 20000 moved from the storage vault to the main vault and 5000 paid from the main vault
-' to cashier 1, vault balances read back. Teller GL entries are off (TellerGLAcEntryReqd 0), so
-' no voucher is posted.
+' to cashier 1, with the bank's teller GL entries on: each leg writes a voucher on its vault's GL head,
+' authorised as it is entered (bank nature 25). Vault balances and the voucher read back.
 Public Class VaultJobTests
+
+    Private Const MainHead As Double = 9999001000901
+    Private Const StoreHead As Double = 9999001000902
 
     <Fact>
     Public Sub VaultsArePassedOpenedAndPayTheCashier()
@@ -16,8 +19,12 @@ Public Class VaultJobTests
     End Sub
 
     Private Shared Sub VaultScenario()
+        OpenHead(MainHead, "J09 MAIN VAULT")
+        OpenHead(StoreHead, "J09 STRONG ROOM")
+        ' The client runs in en-US: vault types are saved under its UI language.
         Dim ui As CultureInfo = Thread.CurrentThread.CurrentUICulture
         Thread.CurrentThread.CurrentUICulture = New CultureInfo("en-US")
+        SetTellerGLEntry(1)
         Try
             Dim codes As New List(Of Integer)
             For Each baseType As Integer In {1, 2}
@@ -28,7 +35,7 @@ Public Class VaultJobTests
                 Assert.Equal("en-US", vtBack.LangId)
 
                 Dim vault As New bVaultMaster With {.VaultType = vt.VaultType, .VaultBaseType = baseType, .CurrencyCode = "INR",
-                    .BranchCode = 1, .GLAcNo = 20100 + baseType, .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 1,
+                    .BranchCode = 1, .GLAcNo = If(baseType = 1, MainHead, StoreHead), .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 1,
                     .Authorised = 1, .Operationmode = EnumClass.OperationModeNumbers.OperationMode_Create, .OperationOpr = 1,
                     .OperationEntryDate = #12/14/2026#}
                 Assert.True(vault.IsValid())
@@ -43,24 +50,27 @@ Public Class VaultJobTests
                 Assert.Equal(vt.VaultType, vBack.VaultType)
 
                 Dim bal As New bVaultBalances With {.VaultCode = vault.Code, .BalanceDate = #12/14/2026#,
-                    .OpeningBalance = 50000D * (3 - baseType), .ClosingBalance = 50000D * (3 - baseType), .C1000 = 50 * (3 - baseType), .C500 = 0}
+                    .OpeningBalance = 50000D * (3 - baseType), .ClosingBalance = 50000D * (3 - baseType), .C1000 = 50 * (3 - baseType)}
                 Assert.True(bal.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
                 codes.Add(vault.Code)
             Next
 
-            Dim move As New bVaultTransactions With {.OptionId = EnumClass.VaultTrnOptionID.Debit, .VaultCode = codes(1),
-                .ToVaultCode = codes(0), .AcNo = 20102, .BranchCode = 1, .CurrencyCode = "INR", .Amount = 20000D, .C1000 = 20,
-                .EntryNode = 1, .UserID = 1, .TrnDate = #12/14/2026#}
+            Dim move As bVaultTransactions = Transfer(codes(1), StoreHead, 20000D, 20)
+            move.ToVaultCode = codes(0)
             Assert.True(move.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Dim pay As New bVaultTransactions With {.OptionId = EnumClass.VaultTrnOptionID.Debit, .VaultCode = codes(0),
-                .AcNo = 20101, .BranchCode = 1, .CurrencyCode = "INR", .Amount = 5000D, .C1000 = 5,
-                .EntryNode = 1, .UserID = 1, .TrnDate = #12/14/2026#}
+            Dim pay As bVaultTransactions = Transfer(codes(0), MainHead, 5000D, 5)
             Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim trn As New bVaultTransactions
             Assert.True(trn.GetRecord(pay.AutoNo, #12/14/2026#, 1))
             Assert.Equal(5000D, trn.Amount)
             Assert.Equal(codes(0), trn.VaultCode)
-            Assert.Equal(1S, trn.Authorised)
+            Assert.NotEqual(0, trn.ScrollId)
+            Dim voucher As New bDailyTransactions
+            Assert.True(voucher.GetRecord(1, #12/14/2026#, trn.DailyAuto))
+            Assert.Equal(1S, voucher.Authorised)
+            Assert.Equal(5000D, voucher.Amount)
+            Assert.Equal(MainHead, voucher.AcNo)
+            Assert.Equal(CShort(EnumClass.TransactionNatureEnum.Credit), CShort(voucher.CrDr))
 
             Dim main As New bVaultBalances, store As New bVaultBalances
             Assert.True(main.GetRecord(codes(0)))
@@ -72,10 +82,45 @@ Public Class VaultJobTests
             Assert.Equal(30000D, store.ClosingBalance)
             Assert.Equal(30, store.C1000)
             Assert.Equal(1, store.Payment)
-            Assert.Equal(20101L, main.GLAcNo)
+            Assert.Equal(CLng(MainHead), main.GLAcNo)
         Finally
+            SetTellerGLEntry(0)
             Thread.CurrentThread.CurrentUICulture = ui
         End Try
+    End Sub
+
+    ' Cash out of a vault to cashier 1 in 1000 notes, with its GL leg as the client fills it.
+    Private Shared Function Transfer(ByVal vault As Integer, ByVal head As Double, ByVal amount As Decimal, ByVal notes As Integer) As bVaultTransactions
+        Dim t As New bVaultTransactions With {.OptionId = EnumClass.VaultTrnOptionID.Debit, .VaultCode = vault, .AcNo = CLng(head),
+            .BranchCode = 1, .CurrencyCode = "INR", .Amount = amount, .C1000 = notes, .EntryNode = 1, .UserID = 1, .TrnDate = #12/14/2026#}
+        With t.MyDailyTrn
+            .AcNo = head : .BranchCode = 1 : .Amount = amount : .TrnDate = #12/14/2026# : .CurrencyCode = "INR"
+            .CurrencyRate = 1 : .CurrencyAmount = amount : .Particulars = "J09 VAULT CASH" : .OperatorID = 1 : .EntryNode = 1
+            .TrnType = EnumClass.TransactionTypeEnum.GL : .VoucherType = EnumClass.VoucherTypesEnum.HCVault
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.HeadCasher
+        End With
+        Return t
+    End Function
+
+    Private Shared Sub SetTellerGLEntry(ByVal value As Short)
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.TellerGLAcEntryReqd = value
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' A GL head of type 1 for a vault: its account row and statistical codes, then its GL/PL row.
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = name,
+            .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno
+        head.BranchCode = 1
+        head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
 End Class
