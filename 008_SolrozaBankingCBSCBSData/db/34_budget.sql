@@ -190,3 +190,34 @@ CREATE TABLE PassBook (
   PRIMARY KEY (Acno, DepositNumber)
 )
 GO
+-- Reprints of a voucher (bVoucherRePrintHistory); dVoucherRePrintHistory numbers Auto.
+CREATE TABLE VoucherRePrintHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Type int,
+  Opr int,
+  EntryNode int,
+  EntryTime datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Special particulars of a voucher (bTrnSPL), joined by the party statement for the cheque number.
+CREATE TABLE TrnSpl (
+  TrnNo int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  ScrollID int,
+  Particulars varchar(2000),
+  Status smallint,
+  CorrAcNo numeric(18,0),
+  MOFParticulars varchar(255),
+  CorrAcName varchar(100),
+  CorrBranchCode int,
+  CorrBranchName varchar(100),
+  ChequeNo int,
+  MOFCurrencyCode varchar(10),
+  MOFAmount money,
+  MOFDiffAmt money,
+  PRIMARY KEY (TrnNo, TrnDate, BranchCode)
+)
+GO

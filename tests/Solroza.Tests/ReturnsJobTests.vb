@@ -138,4 +138,68 @@ Public Class ReturnsJobTests
         Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1).Select("CollAgent = " & agentNo).Length)
     End Sub
 
+    <Fact>
+    Public Sub AnSbAccountGetsItsPassbookLinesAndStatementAndAVoucherReprintIsLogged()
+        Client.Run(AddressOf StatementScenario)
+    End Sub
+
+    Private Shared Sub StatementScenario()
+        Dim acno As Double = OpenSb("LATA IYER")
+        Dim book As New bPassBook With {.BranchCode = 1, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
+            .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
+        Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1, #12/14/2026#, CLng(acno), CLng(acno), #12/14/2026#, #12/14/2026#, 0, False, 3, False, 0, 1)
+        Assert.Equal(1, stmt.Rows.Count)
+        Assert.Equal("LATA IYER", stmt.Rows(0)("Name"))
+
+        Dim printed As New bPassBook
+        Assert.True(printed.GetRecord(acno, 0))
+        printed.LinesPrinted = 3 : printed.LastPrintedDate = #12/14/2026#
+        Assert.True(printed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim bookBack As New bPassBook
+        Assert.True(bookBack.GetRecord(acno, 0))
+        Assert.Equal(3S, bookBack.LinesPrinted)
+        Assert.Equal(20S, bookBack.PassBookPages)
+
+        ' A voucher reprinted is logged; a log entry that does not exist comes back with the code's message.
+        Dim reprint As New bVoucherRePrintHistory With {.Acno = acno, .Type = 1, .Opr = 1, .EntryNode = 3, .EntryTime = Now}
+        Assert.True(reprint.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim reprintBack As New bVoucherRePrintHistory
+        Assert.True(reprintBack.GetRecord(reprint.Auto))
+        Assert.Equal(acno, reprintBack.Acno)
+        Dim missing As New bVoucherRePrintHistory
+        Assert.False(missing.GetRecord(reprint.Auto + 1000))
+        Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.strError)
+    End Sub
+
+    ' An authorised customer and an SB account (type 10) for it, passed by a second user (as J06 opens one).
+    Private Shared Function OpenSb(ByVal name As String) As Double
+        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("checker") Then
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("checker"))
+        End If
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = user.Code, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
 End Class
