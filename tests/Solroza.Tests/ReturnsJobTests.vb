@@ -149,18 +149,40 @@ Public Class ReturnsJobTests
             .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
         Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
-        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1, #12/14/2026#, CLng(acno), CLng(acno), #12/14/2026#, #12/14/2026#, 0, False, 3, False, 0, 1)
-        Assert.Equal(1, stmt.Rows.Count)
-        Assert.Equal("LATA IYER", stmt.Rows(0)("Name"))
-
         Dim printed As New bPassBook
         Assert.True(printed.GetRecord(acno, 0))
-        printed.LinesPrinted = 3 : printed.LastPrintedDate = #12/14/2026#
+        printed.LinesPrinted = 3 : printed.LastPrintedDate = WorkingDate
         Assert.True(printed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim bookBack As New bPassBook
         Assert.True(bookBack.GetRecord(acno, 0))
         Assert.Equal(3S, bookBack.LinesPrinted)
         Assert.Equal(20S, bookBack.PassBookPages)
+
+        ' Three credits to a GL head in one transfer scroll, passed (as J07 posts them); the day's
+        ' statement of the head runs its balance on by each credit.
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J35 SALARIES PAYABLE")
+        OpenHead(CrHead, "J35 SALARY CLEARING")
+        SetPassingLimit(9, 100000D)
+        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        For Each amount As Decimal In {100D, 200D, 300D}
+            Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+            cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+            Assert.True(cr.IsValid(), cr.ErrorStr)
+            Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Next
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+
+        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1, WorkingDate, CLng(CrHead), CLng(CrHead), WorkingDate, WorkingDate, 0, False, 3, False, 0, 1)
+        Dim rows = stmt.Rows.Cast(Of DataRow).ToList()
+        Dim amounts = rows.Select(Function(r) CDec(r("Amount"))).ToList()
+        Assert.Equal({100D, 200D, 300D}, amounts.Distinct().OrderBy(Function(a) a).ToArray())
+        Assert.Equal(CDec(rows(0)("opbal")) + amounts.Sum(), CDec(rows.Last()("Balance")))
+        Assert.All(rows, Sub(r) Assert.Equal("By - ", Left(CStr(r("Particulars")), 5)))
+        Assert.EndsWith("J35 SALARY", CStr(rows(0)("Particulars")))
 
         ' A voucher reprinted is logged; a log entry that does not exist comes back with the code's message.
         Dim reprint As New bVoucherRePrintHistory With {.Acno = acno, .Type = 1, .Opr = 1, .EntryNode = 3, .EntryTime = Now}
@@ -172,6 +194,60 @@ Public Class ReturnsJobTests
         Assert.False(missing.GetRecord(reprint.Auto + 1000))
         Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.strError)
     End Sub
+
+    Private Const DrHead As Double = 9999001003501
+    Private Const CrHead As Double = 9999001003502
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode (as J07).
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' A GL head of type 1 with its statistical codes and GL/PL row (as J07 opens one).
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = name,
+            .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno : head.BranchCode = 1 : head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' The passing level's limits for branch 1's grade (as J07 sets them).
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
+        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J35 SALARY", .OperatorID = 1, .EntryNode = 3}
+    End Function
 
     ' An authorised customer and an SB account (type 10) for it, passed by a second user (as J06 opens one).
     Private Shared Function OpenSb(ByVal name As String) As Double
@@ -197,6 +273,8 @@ Public Class ReturnsJobTests
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        ac.ProcessOver = 1 ' the opening screens are done
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim pass As New bAccounts With {.Supervisor = user.Code, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
