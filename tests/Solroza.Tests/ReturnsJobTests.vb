@@ -1,8 +1,9 @@
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
-' J34 budget and KPI, J36 CMS collections and J35 passbook/statements, run as the client runs them
-' on the SQL Server stand-in with the database folder's starting data (branch 1, user admin = 1).
+' J34 budget and KPI, J36 CMS collections and J35 passbook, statement and voucher reprint log, run as
+' the client runs them on the SQL Server stand-in with the database folder's starting data (branch 1,
+' user admin = 1).
 Public Class ReturnsJobTests
 
     <Fact>
@@ -139,7 +140,7 @@ Public Class ReturnsJobTests
     End Sub
 
     <Fact>
-    Public Sub AnSbAccountGetsItsPassbookLinesAndStatementAndAVoucherReprintIsLogged()
+    Public Sub AnSbAccountGetsAPassbookAHeadItsStatementOfThreeCreditsAndAReprintIsLogged()
         Client.Run(AddressOf StatementScenario)
     End Sub
 
@@ -273,8 +274,6 @@ Public Class ReturnsJobTests
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        ac.ProcessOver = 1 ' the opening screens are done
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim pass As New bAccounts With {.Supervisor = user.Code, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
