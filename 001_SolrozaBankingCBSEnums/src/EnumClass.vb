@@ -1545,9 +1545,9 @@ Public Class EnumClass
         IscFrTd
         NotAuthorised
         [ReadOnly]
-        Paid
-        StopPayment
-        Reserved
+        Paid = 1
+        StopPayment = 2
+        Reserved = 13
         Valid
         ClosedAcResidue
         Cancelled
