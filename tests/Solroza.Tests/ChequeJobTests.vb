@@ -3,7 +3,8 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J10 cheque books, run as the client runs them on the SQL Server stand-in: two 25-leaf books of a new
-' series taken into HO stock (branch 9999), despatched to branch 1, passed, received and passed at the branch.
+' series taken into HO stock (branch 9999), despatched to branch 1, passed, received and passed at the
+' branch; the first issued from branch stock to an SB account and passed; a leaf paid, a leaf stopped.
 Public Class ChequeJobTests
 
     Private Const Series As String = "J10"
@@ -18,8 +19,8 @@ Public Class ChequeJobTests
         ' Each run takes two new books after those of earlier runs.
         Dim start As Integer = New dChequeBookStockTrnHO().GetRecord(0, "select * from chequebookstocktrnho where series='" & Series & "'").Rows.Count * 25 + 1
         For i As Integer = 0 To 1
-            Dim book As New bChequeBookStockTrnHO With {.Pages = 25, .Series = Series, .StartPage = start + i * 25, .CurrencyCode = "INR"}
-            Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim stockBook As New bChequeBookStockTrnHO With {.Pages = 25, .Series = Series, .StartPage = start + i * 25, .CurrencyCode = "INR"}
+            Assert.True(stockBook.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Next
 
         Dim summary As New bChequeBookSummary
@@ -48,7 +49,66 @@ Public Class ChequeJobTests
         Assert.Equal(held + 2, summary.Pages25)
         Dim stock As DataTable = New bChequeBookStockTrnBr().GetAvailableSeriesForIssue(1, 25, 0, "INR")
         Assert.Single(stock.Select("series='" & Series & "'"))
+
+        ' The first book goes to a new SB account, marked by the maker and passed by a checker.
+        ChequeBooksForSb()
+        Dim custNo As Integer
+        Dim acno As Double = OpenSb("MEERA NAIR", custNo)
+        Dim issue As New bChequeBookStockTrnBr With {.BranchCode = 1, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
+            .StartPage = start, .lngNoOfBooks = 1, .CurrencyCode = "INR", .lngUserID = 1, .DispatchThru = "BY HAND"}
+        Assert.True(issue.MarkChequeBookForCustomer(False), issue.ErrorStr)
+        Dim request() As DataRow = issue.GetListForCustomerDespatchAutho(1, 0).Select("acno=" & acno)
+        Assert.Single(request)
+        Assert.True(issue.PassRejectForCustomerDespatch(CInt(request(0)("auto")), 2, False, EnumClass.TransactionPassRejectEnum.Pass), issue.ErrorStr)
+
+        Dim book As New bChequeBook
+        Assert.True(book.GetRecordForTransaction(1, acno, start + 24, Series))
+        Assert.Equal(start, book.ChequeNumber)
+        Assert.Equal(1S, book.Authorised)
+        Assert.Equal(New String("0"c, 25), book.PaidInd)
+        Assert.True(book.IsValidChequeNumber(acno, start, 1, Series, False), book.ErrorStr)
+
+        ' Leaf 1 paid, leaf 2 stopped; a number outside the book is not found.
+        Assert.True(book.ChequeStatusMarking(2, acno, start, Series))
+        Assert.True(book.ChequeStatusMarking(1, acno, start + 1, Series))
+        Dim check As New bChequeBook
+        Assert.False(check.IsValidChequeNumber(acno, start, 1, Series, False))
+        Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0153") & "|", check.ErrorStr)
+        check = New bChequeBook
+        Assert.False(check.IsValidChequeNumber(acno, start + 1, 1, Series, False))
+        Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0152") & "|", check.ErrorStr)
+        check = New bChequeBook
+        Assert.False(check.IsValidChequeNumber(acno, start + 25, 1, Series, False))
+        Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0148") & "|", check.ErrorStr)
     End Sub
+
+    ' Savings accounts (type 10) get the cheque book facility.
+    Private Shared Sub ChequeBooksForSb()
+        Dim sb As New bAccountType
+        Assert.True(sb.GetRecord(10, "INR"))
+        If sb.CheqBkFacilityApplicable = 1 Then Return
+        sb.CheqBkFacilityApplicable = 1
+        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' An authorised customer and a passed SB account of branch 1, as J06 opens them.
+    Private Shared Function OpenSb(ByVal name As String, ByRef no As Integer) As Double
+        no = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
 
     ' The head office is branch 9999 (the code reads branch 0 as 9999): entered once like branch 1.
     Private Shared Sub HeadOffice()
