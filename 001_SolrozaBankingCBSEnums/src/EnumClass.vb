@@ -258,8 +258,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum ACTypeStatus
+        Closed = 9
         Deleted
-        Closed
     End Enum
 
     Public Enum AlertType
