@@ -1,0 +1,65 @@
+-- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
+-- stand-in (stubs/SqlServer) into PostgreSQL.
+-- Cash counter (J08): the cashier's drawer per branch, teller and currency (balances, note and coin
+-- counts of the day and of the previous day). CashierAccounts is in 02_users.sql and
+-- CashierTransactions in 07_posting.sql. Batches are split on lines holding just GO.
+
+-- One row per branch, teller code (the user's code) and currency, as bCashier reads and writes it
+-- and lanvovexProc_CashierTransInsert updates it; key as dCashier.GetRecordByCurrCode finds it.
+CREATE TABLE Cashier (
+  BranchCode int NOT NULL,
+  Code int NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  BalanceDate datetime,
+  OpeningBalance money,
+  Receipt int,
+  Credit money,
+  Payment int,
+  Debit money,
+  ClosingBalance money,
+  C10000 int,
+  C5000 int,
+  C2000 int,
+  C1000 int,
+  C500 int,
+  C250 int,
+  C200 int,
+  C100 int,
+  C50 int,
+  C25 int,
+  C20 int,
+  C10 int,
+  C5 int,
+  C2 int,
+  C1 int,
+  Coins money,
+  Coin1 int,
+  Coin2 int,
+  Coin5 int,
+  Coin10 int,
+  POpeningBalance money,
+  PClosingBalance money,
+  PDate datetime,
+  P10000 int,
+  P5000 int,
+  P2000 int,
+  P1000 int,
+  P500 int,
+  P250 int,
+  P200 int,
+  P100 int,
+  P50 int,
+  P25 int,
+  P20 int,
+  P10 int,
+  P5 int,
+  P2 int,
+  P1 int,
+  Pcoins money,
+  PCoin1 int,
+  PCoin2 int,
+  PCoin5 int,
+  PCoin10 int,
+  PRIMARY KEY (BranchCode, Code, CurrencyCode)
+)
+GO
