@@ -5251,7 +5251,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum UserAuthoEnum
-        Authorised
+        Authorised = 1
     End Enum
 
     Public Enum UserIndicator
@@ -6483,8 +6483,8 @@ Public Class EnumClass
         bCurrent
         bOtherdeposit
         bPL
-        bSBcd
-        bSuraksha
+        bSBcd = 2
+        bSuraksha = 7
         bTermloan
         dorroVan = 1
     End Enum
