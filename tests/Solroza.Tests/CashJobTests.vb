@@ -16,6 +16,8 @@ Public Class CashJobTests
     End Sub
 
     Private Shared Sub CashScenario()
+        CreatePostingProcedures()
+        SetPassingLimit(9, 100000D)
         Dim terminal As Short
         Dim teller As Integer = OpenTeller("j08cash", terminal)
         Dim drawer As New bCashier With {.UserId = teller, .TellerCurrency = "INR"}
@@ -23,6 +25,25 @@ Public Class CashJobTests
         Assert.Equal(teller, drawer.TCashierNumber)
         Assert.Equal(TellerGL, drawer.TellerGLAcno)
         Assert.Equal("INR", drawer.CurrencyCode)
+        Dim before As New bCashier
+        Assert.True(before.GetRecordByCurrCode(1, "INR", teller))
+
+        Dim sb As Double = OpenSb("LATA IYER", teller)
+        Dim dep As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcReceipt, 1000D)
+        dep.C500 = 2
+        dep.DivertForAutho = True
+        Assert.True(dep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), dep.ErrorStr)
+        Dim autho As New bCashierTransactions
+        Assert.True(autho.Pass(1, WorkingDate, dep.DailyAuto, teller, 1, 3), autho.ErrorStr)
+
+        Dim after As New bCashier
+        Assert.True(after.GetRecordByCurrCode(1, "INR", teller))
+        Assert.Equal(before.C500 + 2, after.C500)
+        Assert.Equal(before.Credit + 1000D, after.Credit)
+        Assert.Equal(before.ClosingBalance + 1000D, after.ClosingBalance)
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(1000D, ac.AccountMaster.ClearBalance)
     End Sub
 
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
@@ -66,6 +87,83 @@ Public Class CashJobTests
             Assert.True(drawer.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
         Return teller
+    End Function
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
+            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
+        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    ' A cash receipt (option 1) or payment (option 2) at the teller's counter with its daily voucher,
+    ' as the client fills them after the account check.
+    Private Shared Function CashEntry(ByVal teller As Integer, ByVal terminal As Short, ByVal acno As Double,
+                                      ByVal optionId As EnumClass.eReceiptPayment, ByVal amount As Decimal) As bCashierTransactions
+        ' The voucher is a cash credit (1) or cash debit (4); the drawer reads receipts and payments under
+        ' the names this class compares with.
+        Dim receipt As Boolean = optionId = EnumClass.eReceiptPayment.AcToAcReceipt
+        Dim crdr As Short = If(receipt, 1S, 4S)
+        Dim t As New bCashierTransactions With {.BranchCode = 1, .TrnDate = WorkingDate, .CashierNumber = CShort(teller),
+            .CashierID = CShort(teller), .EntryNode = terminal, .OptionId = optionId, .AcNo = acno,
+            .CrDr = If(receipt, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit),
+            .Amount = amount, .CurrencyCode = "INR", .TrnSubOption = bCashierTransactions.CashierTrnSubOptionEnum.cshCrGeneral}
+        Assert.True(t.IsValidAccount(acno, CShort(optionId)), t.ErrorStr)
+        With t.MyDailyTrn
+            .AcNo = acno : .BranchCode = 1 : .TrnDate = WorkingDate : .CrDr = crdr : .Amount = amount
+            .TrnType = EnumClass.TransactionTypeEnum.CASH : .VoucherType = t.VoucherType
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE : .CurrencyCode = "INR" : .CurrencyRate = 1
+            .CurrencyAmount = amount : .Particulars = "J08 CASH" : .OperatorID = teller : .EntryNode = terminal
+        End With
+        Return t
+    End Function
+
+    ' An authorised customer with an SB account (type 10) passed by the teller.
+    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
     End Function
 
     ' A GL head of type 1 (the teller's cash): its account row with its statistical codes, then its
