@@ -4,14 +4,16 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J08 cash counter, run as the client runs it on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026): a teller user at a terminal, the teller's INR
-' account passed and the drawer opened with notes.
+' account passed and the drawer opened with notes; a cash deposit of 1000 (two notes of 500) and a
+' withdrawal of 500 (five notes of 100) on an SB account, each diverted and passed by a supervisor;
+' the drawer's notes and totals and the account's balance read back.
 Public Class CashJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const TellerGL As Double = 9999001000801
 
     <Fact>
-    Public Sub ACashierIsOpenedWithNotes()
+    Public Sub ACashierOpenedWithNotesTakesADepositAndPaysAWithdrawal()
         Client.Run(AddressOf CashScenario)
     End Sub
 
@@ -44,6 +46,20 @@ Public Class CashJobTests
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(1000D, ac.AccountMaster.ClearBalance)
+
+        ' A withdrawal of 500 in five notes of 100, passed in the same way.
+        Dim wdl As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcPayment, 500D)
+        wdl.C100 = 5
+        wdl.DivertForAutho = True
+        Assert.True(wdl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), wdl.ErrorStr)
+        Assert.True(New bCashierTransactions().Pass(1, WorkingDate, wdl.DailyAuto, teller, 1, 3))
+        Dim paid As New bCashier
+        Assert.True(paid.GetRecordByCurrCode(1, "INR", teller))
+        Assert.Equal(after.C100 - 5, paid.C100)
+        Assert.Equal(after.Debit + 500D, paid.Debit)
+        Assert.Equal(after.ClosingBalance - 500D, paid.ClosingBalance)
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(500D, ac.AccountMaster.ClearBalance)
     End Sub
 
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
