@@ -258,8 +258,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum ACTypeStatus
-        Deleted
-        Closed
+        Deleted = 8
+        Closed = 9
     End Enum
 
     Public Enum AlertType
@@ -1545,9 +1545,9 @@ Public Class EnumClass
         IscFrTd
         NotAuthorised
         [ReadOnly]
-        Paid
-        StopPayment
-        Reserved
+        Paid = 1
+        StopPayment = 2
+        Reserved = 13
         Valid
         ClosedAcResidue
         Cancelled
