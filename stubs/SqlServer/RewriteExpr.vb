@@ -261,16 +261,19 @@ Partial Public Module Rewrite
         End Select
     End Function
 
-    ''' <summary>ORDER BY items sort NULLs first when ascending, as SQL Server does.</summary>
+    ''' <summary>ORDER BY items sort NULLs first when ascending, as SQL Server does. After a UNION, a
+    ''' table-qualified item names the result column (SQL Server takes it from the first select).</summary>
     Private Sub OrderBy(ByVal l As List(Of Tok))
-        Dim i = 0
+        Dim i = 0, afterSet = False
         While i + 1 < l.Count
+            If l(i).Is("UNION", "EXCEPT", "INTERSECT") Then afterSet = True
             If l(i).Is("ORDER") AndAlso l(i + 1).Is("BY") Then
                 Dim a = i + 2, e = a
                 While e < l.Count AndAlso Not l(e).Is("UNION", "EXCEPT", "INTERSECT", "FOR", "OPTION") AndAlso Not (l(e).K = TT.R AndAlso l(e).U.StartsWith("LIMIT")) : e += 1 : End While
                 Dim items = Split(l, a, e)
                 For Each it In items
                     If it.Count = 0 Then Continue For
+                    If afterSet AndAlso it.Count >= 3 AndAlso it(0).IsName() AndAlso it(1).T = "." AndAlso it(2).IsName() Then it.RemoveRange(0, 2)
                     it.Add(Raw(If(it(it.Count - 1).Is("DESC"), "NULLS LAST", "NULLS FIRST")))
                 Next
                 Dim nl = Join(items)
