@@ -597,14 +597,15 @@ Partial Public Class dDailytransactions
     End Sub
 
     ''' <summary>
-    ''' The vouchers of one transfer scroll entered at lgBranchId, in entry order, with zero
+    ''' The transfer vouchers (CrDr 3 and 6; cash scrolls are numbered apart) of one transfer scroll
+    ''' entered at lgBranchId, in entry order, with zero
     ''' columns for the exchange/commission figures the business layer fills in. Deletion_ID 0
     ''' gives the live vouchers; any other value gives those whose status is that value.
     ''' </summary>
     Public Function GetTrnLstForTransferByScroll(ByVal lgScrollId As Integer, ByVal lgBranchId As Integer, Optional ByVal Deletion_ID As Short = 0) As DataTable
         Try
             Return OpenParamTable(TableName, "select d.*, 0.0 as cmexch, 0.0 as commission, 0.0 as serviceTax, 0.0 as LockerPenal, 0.0 as MOFCrDiffAmt, 0.0 as MOFDrDiffAmt" &
-                                  " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and " & GetIsNullForSQL() & "(d.status,0)=@p2 order by d.auto",
+                                  " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and d.crdr in (3,6) and " & GetIsNullForSQL() & "(d.status,0)=@p2 order by d.auto",
                                   lgScrollId, lgBranchId, Deletion_ID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTrnLstForTransferByScroll", g_modName, True)
