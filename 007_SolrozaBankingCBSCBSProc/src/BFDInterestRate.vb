@@ -409,9 +409,9 @@ ByRef CrDepAmt As Decimal, ByRef iDays As Short, ByRef iMonth As Short, ByVal pI
             ' were stored as DBNull come back as zero.
             rsMain = objRs
             FillProperties()
-            ' When the option-4 check finds no row, the row being saved gets this fixed expiry
-            ' instead of the one set on the ExpiryDate property.
-            If Success = True Then rsMain.Rows(0)("ExpiryDate") = "31-Dec-2025"
+            ' When the option-4 check finds no row, the row being saved is the pattern in force and
+            ' stays open: it gets the last date a datetime holds instead of the ExpiryDate property.
+            If Success = True Then rsMain.Rows(0)("ExpiryDate") = "31-Dec-9999"
             Success1 = objDFD.InsertUpdateRecord(rsMain)
             ' Reloads the properties from the row after the save, so they match what was
             ' passed to the data layer.
