@@ -4,7 +4,8 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
-' slab of 12 months (bFDInterestRate) read by the deposit's FindRate for two amounts.
+' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
+' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -32,5 +33,79 @@ Public Class DepositJobTests
         p.Months(2) = 12 : p.Operator_Renamed(2) = "=" : p.RegularRate(2) = 7.5D : p.PrematureRate(2) = 6.5D
         Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
+
+    <Fact>
+    Public Sub FixedDepositsAreOpenedOnFDAccountsAndReadBack()
+        Client.Run(AddressOf OpeningScenario)
+    End Sub
+
+    ' Two deposits of one customer on FD accounts (type 20), each with the pattern's rate and the
+    ' maturity the code computes (simple interest), saved as the FD opening voucher saves them
+    ' (Accounts.DepositMaster.InsertUpdateRecord) and read back.
+    Private Shared Sub OpeningScenario()
+        EnterRatePattern()
+        Dim cust As Integer = NewCustomer("USHA MENON")
+        For Each d In {New With {.Amount = 10000D, .Months = 12S, .Rate = 7.5D, .Maturity = 10750D},
+                       New With {.Amount = 5000D, .Months = 6S, .Rate = 6D, .Maturity = 5150D}}
+            Dim fd As Double = OpenAccount(cust, "USHA MENON", 20)
+            Dim dm As New bDepositMaster
+            With dm
+                .BranchCode = 1 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
+                .PeriodMonth = d.Months : .InterestPattern = Pattern : .Status = EnumClass.AccountStatusEnum.OpenAccount
+                .InterestRate = CDec(dm.FindRate(Pattern, WorkingDate, d.Amount, d.Months, 0))
+                .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2
+                .MaturityAmount = .GetMaturity(EnumClass.TDNatureEnum.FixedDeposit, 20, d.Amount, d.Months, 0, WorkingDate,
+                    CDate(.MaturityDate), .InterestRate, 2, 0, False, 0D, "INR")
+            End With
+            Assert.Equal(d.Rate, dm.InterestRate)
+            Assert.Equal(d.Maturity, dm.MaturityAmount)
+            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.Equal(1S, dm.DepositNumber)
+            Dim back As New bDepositMaster
+            Assert.True(back.GetRecord(fd, dm.DepositNumber))
+            Assert.Equal(d.Amount, back.DepositAmount)
+            Assert.Equal(d.Rate, back.InterestRate)
+            Assert.Equal(d.Maturity, back.MaturityAmount)
+            Assert.Equal(WorkingDate.AddMonths(d.Months), CDate(back.MaturityDate))
+        Next
+    End Sub
+
+    Private Shared Function NewCustomer(ByVal name As String) As Integer
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Return no
+    End Function
+
+    ' An account of the type (10 SB, 20 FD) for the customer, entered by admin and passed by the checker.
+    Private Shared Function OpenAccount(ByVal custNo As Integer, ByVal name As String, ByVal acType As Short) As Double
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, acType)
+        ac.AcNo = If(last = 0, 1000000001L + acType * 1000000L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
+        ac.CustomerNumber = custNo : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1 : ac.AllowAccessFromOtherBranch = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = Checker(), .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+    ' A checker with passing level 1 (the starting admin, level 9, enters).
+    Private Shared Function Checker() As Integer
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("checker") Then
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("checker"))
+        End If
+        Return user.Code
+    End Function
 
 End Class
