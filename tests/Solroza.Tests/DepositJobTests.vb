@@ -41,7 +41,8 @@ Public Class DepositJobTests
 
     ' Two deposits of one customer on FD accounts (type 20), each with the pattern's rate and the
     ' maturity the code computes (simple interest), saved as the FD opening voucher saves them
-    ' (Accounts.DepositMaster.InsertUpdateRecord) and read back.
+    ' (Accounts.DepositMaster.InsertUpdateRecord) and read back; an interest payment is refused while
+    ' the receipt is in custody.
     Private Shared Sub OpeningScenario()
         EnterRatePattern()
         Dim cust As Integer = NewCustomer("USHA MENON")
@@ -67,6 +68,11 @@ Public Class DepositJobTests
             Assert.Equal(d.Rate, back.InterestRate)
             Assert.Equal(d.Maturity, back.MaturityAmount)
             Assert.Equal(WorkingDate.AddMonths(d.Months), CDate(back.MaturityDate))
+            ' Its interest may be paid, but not while the receipt is held in custody.
+            Assert.True(back.IsValidForInterestPayment(0), back.ErrorStr)
+            back.ReceiptInCustody = 1
+            Assert.False(back.IsValidForInterestPayment(0))
+            Assert.Equal(back.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0526") & "|", back.ErrorStr)
         Next
     End Sub
 
