@@ -129,11 +129,18 @@ Partial Public Class Engine
                 Dim a = EvalLocal(n.FirstExpression, f)
                 Return If(Conv.Compare(a, EvalLocal(n.SecondExpression, f)) = 0, DBNull.Value, a)
             Case TypeOf e Is ParameterlessCall
-                If CType(e, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp Then Return Now
+                If CType(e, ParameterlessCall).ParameterlessCallType = ParameterlessCallType.CurrentTimestamp Then Return DatetimeNow()
             Case TypeOf e Is FunctionCall
                 Return CallLocal(CType(e, FunctionCall), f)
         End Select
         Throw New NotLocal
+    End Function
+
+    ''' <summary>GETDATE as datetime holds it: the millisecond that the nearest 1/300 s tick reads back as.</summary>
+    Private Shared Function DatetimeNow() As Date
+        Dim t = Now
+        Dim frac = t.Ticks Mod TimeSpan.TicksPerSecond
+        Return New Date(t.Ticks - frac + TimeSpan.TicksPerMillisecond * CLng(Math.Round(Math.Round(frac * 300.0 / TimeSpan.TicksPerSecond) / 0.3)))
     End Function
 
     Private Function CallLocal(ByVal fc As FunctionCall, ByVal f As Frame) As Object
@@ -150,7 +157,7 @@ Partial Public Class Engine
         Select Case ps.Count
             Case 0
                 Select Case n
-                    Case "GETDATE", "CURRENT_TIMESTAMP" : Return Now
+                    Case "GETDATE", "CURRENT_TIMESTAMP" : Return DatetimeNow()
                     Case "DB_NAME" : Return pg.Database
                     Case "SCOPE_IDENTITY", "XACT_STATE", "ERROR_MESSAGE", "ERROR_NUMBER", "ERROR_SEVERITY", "ERROR_STATE", "ERROR_LINE", "ERROR_PROCEDURE"
                         Return GlobalValue(n)

@@ -79,7 +79,8 @@ CREATE OR REPLACE FUNCTION tsql_isblank(smallint) RETURNS boolean LANGUAGE sql I
 CREATE OR REPLACE FUNCTION tsql_isblank(timestamp) RETURNS boolean LANGUAGE sql IMMUTABLE AS 'SELECT $1 = timestamp ''1900-01-01''';
 
 -- dates
-CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE AS 'SELECT statement_timestamp()::timestamp';
+-- datetime holds 1/300 s: the time is taken to the millisecond that such a tick reads back as.
+CREATE OR REPLACE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE AS $$SELECT date_trunc('second', t) + make_interval(secs => round(round(extract(microseconds FROM t - date_trunc('second', t)) * 0.0003) / 300.0, 3)) FROM (SELECT statement_timestamp()::timestamp AS t) s$$;
 CREATE OR REPLACE FUNCTION year(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(year FROM $1)::integer';
 CREATE OR REPLACE FUNCTION month(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(month FROM $1)::integer';
 CREATE OR REPLACE FUNCTION day(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT extract(day FROM $1)::integer';
