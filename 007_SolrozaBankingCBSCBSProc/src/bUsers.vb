@@ -946,12 +946,12 @@ Partial Public Class bUsers
                     Exit Function
                 End If
             Else
-                If Me.MultipleLogin = 0 And Me.LoggedIn = 1 And Me.Node <> CurrentNodeID And Me.UserType = Enums.EnumClass.FIUserType.cFIUser And lBankNature <> Enums.EnumClass.BankEnum.ROK_RKI Then
+                If Me.MultipleLogin = 0 And Me.LoggedIn = 1 And Me.Node <> CurrentNodeID And Me.UserType = Enums.EnumClass.FIUserType.iNormalUser And lBankNature <> Enums.EnumClass.BankEnum.ROK_RKI Then
                     DoLogin = Enums.EnumClass.LoginStatusEnum.cMultipleLoginNotAllowed
                     ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0016")
                     Exit Function
                 End If
-                If Me.MultipleLogin = 0 And Me.LoggedIn = 1 And Me.UserType = Enums.EnumClass.FIUserType.cFIUser And (lBankNature = Enums.EnumClass.BankEnum.ROK_RKI Or lBankNature = Enums.EnumClass.BankEnum.ZalvezaSahakariBank) And mvarLoginSoftwareId = 1 Then
+                If Me.MultipleLogin = 0 And Me.LoggedIn = 1 And Me.UserType = Enums.EnumClass.FIUserType.iNormalUser And (lBankNature = Enums.EnumClass.BankEnum.ROK_RKI Or lBankNature = Enums.EnumClass.BankEnum.ZalvezaSahakariBank) And mvarLoginSoftwareId = 1 Then
                     DoLogin = Enums.EnumClass.LoginStatusEnum.cMultipleLoginNotAllowed
                     ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0016")
                     Exit Function
@@ -981,7 +981,7 @@ Partial Public Class bUsers
                     Me.LogOut = DBNull.Value
                     Me.Node = CurrentNodeID
                     If mvarLoginSoftwareId = 1 Then
-                        If Me.UserType = Solroza.Banking.CBS.Enums.EnumClass.FIUserType.cFIUser Then
+                        If Me.UserType = Solroza.Banking.CBS.Enums.EnumClass.FIUserType.iNormalUser Then
                             rtn = Terminals.GetRecord(CurrentNodeID, False)
                             If rtn Then Terminals.UpdateUserForTerminal(Me.mvarCode, CurrentNodeID, True)
                         End If
@@ -1030,7 +1030,7 @@ Partial Public Class bUsers
         Dim dbTerminals As New bTerminals
         Try
 
-            If Me.UserType = Solroza.Banking.CBS.Enums.EnumClass.FIUserType.cFIUser Then
+            If Me.UserType = Solroza.Banking.CBS.Enums.EnumClass.FIUserType.iNormalUser Then
                 rtn = dbTerminals.GetRecord(NodeID, False)
                 If rtn Then dbTerminals.UpdateUserForTerminal(0, NodeID, False)
             End If
