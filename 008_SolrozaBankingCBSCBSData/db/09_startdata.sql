@@ -60,14 +60,14 @@ INSERT INTO RunningNumbers (Name, Value) VALUES
   ('RECPAYNO', 0)
 GO
 -- User admin, branch 1, authorised, not disabled, password due 31-Dec-2027.
--- Password is for 'Admin@123': the value of clsFunctions.EncryptPassword('Admin@123', 'ADMIN', swCBS),
--- which DoLogin compares with when CBSPasswordType is absent (cbs_net). With CBSPasswordType=2 (cbs_vb)
--- DoLogin compares Encrypt3Des('Admin@123', swCBS) = '12B17638D5667D481DF34879C772978D' instead (that is
--- also what the Password property stores for users created through bUsers.InsertUpdateRecord).
+-- Password is for 'Admin@123': Encrypt3Des('Admin@123', swCBS), the form the Password property stores for
+-- users created through bUsers.InsertUpdateRecord and DoLogin compares with under the client's
+-- CBSPasswordType=2 (cbs_vb). Without that setting (cbs_net) DoLogin would compare
+-- EncryptPassword('Admin@123', 'ADMIN', swCBS) = '0E6F111E8CB5FBB22978D2C99696C955', which no saved user holds.
 INSERT INTO Users (Code, AlphaCode, BranchCode, Password, Name, Designation, IdentityNumber, CreationDate, DueDate,
   ChangeFrequency, LogOutTime, Indicator, MultipleLogin, PassingLevel, Node, LoggedIn, Authorised, CurrencyCode,
   AcInputAllow, BalViewOnEntry, BalViewOnAutho, BalViewOnEnq, ReportRights, HODCode)
-VALUES (1, 'admin', 1, '0E6F111E8CB5FBB22978D2C99696C955', 'ADMINISTRATOR', 'ADMINISTRATOR', '1', '20261214', '20271231',
+VALUES (1, 'admin', 1, '12B17638D5667D481DF34879C772978D', 'ADMINISTRATOR', 'ADMINISTRATOR', '1', '20261214', '20271231',
   30, 0, 0, 1, 9, 0, 0, 1, 'INR', 1, 1, 1, 1, 1, 0)
 GO
 -- Table catalogue as dChangeHistory.GenerateTableFieldsList writes it (Users = 175 is also what

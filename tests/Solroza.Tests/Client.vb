@@ -2,7 +2,8 @@ Imports System.IO
 
 ' The client program that is not part of this repository, as the job tests play it: an application
 ' domain of its own with a config as a client's (DBTYPE absent, DBCONNFILEPATH pointing at the
-' cbsdbconn.txt that DBConn saves for the SQL Server stand-in started by stubs/SqlServer/run.sh).
+' cbsdbconn.txt that DBConn saves for the SQL Server stand-in started by stubs/SqlServer/run.sh;
+' CBSPasswordType=2, as bUsers saves every password it takes in the form DoLogin checks under it).
 ' Each scenario runs there through the business classes; a failure comes back as its text.
 Public NotInheritable Class Client
 
@@ -42,6 +43,7 @@ Public NotInheritable Class Client
         Call <configuration><appSettings>
                  <add key="DBCONNFILEPATH" value=<%= sDir %>/>
                  <add key="ErrorLogPath" value=<%= sDir %>/>
+                 <add key="CBSPasswordType" value="2"/>
              </appSettings></configuration>.Save(sConfig)
         Return AppDomain.CreateDomain("client", Nothing, New AppDomainSetup With {
             .ApplicationBase = AppDomain.CurrentDomain.BaseDirectory, .ConfigurationFile = sConfig})
