@@ -163,3 +163,48 @@ CREATE TABLE CashierAccounts (
   PRIMARY KEY (Auto)
 )
 GO
+-- Menus and their rights (dMenuList, TableName MenuList_Net): UserRights and LocationRights hold one
+-- '0'/'1' per user level and branch type, read with substring(UserRights, level, 1) = '1';
+-- UpdateMenuRights saves through UpdateDataTable (key Code).
+CREATE TABLE MenuList_Net (
+  Code int NOT NULL,
+  ParentCode int,
+  MenuLevel smallint,
+  IsTitle smallint,
+  MenuLink varchar(255),
+  MenuMsg varchar(255),
+  UserRights varchar(50),
+  TermRights varchar(50),
+  ProgID int,
+  AllowedByBank smallint,
+  AllowOtherBranchDefault smallint,
+  AllowOtherBranch smallint,
+  AllowOffLineDefault smallint,
+  AllowOffiline smallint,
+  LocationRights varchar(20),
+  MenuType smallint,
+  ReportServerRights varchar(50),
+  MenuOrder int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Menu names per language (dMenuList joins them on Code and UPPER(LangId) = 'EN-US').
+CREATE TABLE MenufunctionNames (
+  Code int NOT NULL,
+  LangId varchar(10) NOT NULL,
+  FunctionName varchar(100),
+  AlphaCode varchar(20),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Starting menus (the menu list comes with the program; no job enters it): a title and the user
+-- master under it, open to levels 1-9 at a branch (LocationRights position 4, BranchTypeEnum.BranchYN).
+INSERT INTO MenuList_Net (Code, ParentCode, MenuLevel, IsTitle, MenuLink, UserRights, TermRights, ProgID, AllowedByBank,
+  LocationRights, MenuType, MenuOrder) VALUES
+  (1, 0, 1, 1, '', '1111111111', '1111111111', 0, 1, '11111', 0, 1),
+  (2, 1, 2, 0, 'frmUsers', '1111111111', '1111111111', 101, 1, '11111', 0, 2)
+GO
+INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
+  (1, 'EN-US', 'MASTERS', 'MST'),
+  (2, 'EN-US', 'USER MASTER', 'USR')
+GO
