@@ -1280,7 +1280,7 @@ Public Class bCities
         Try
             ' CInt throws OverflowException if the running number exceeds Int32.MaxValue
             ' (2,147,483,647).
-            GetCorrectionBatchID = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.BatchID))
+            GetCorrectionBatchID = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try
