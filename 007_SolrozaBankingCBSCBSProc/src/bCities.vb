@@ -91,7 +91,7 @@ Public Class bCities
     ''' </summary>
     Public LastCorrectionOpr As Integer
     ''' <summary>
-    ''' RecordChanges runs during InsertUpdateRecord only when this equals AcAddEditEnum.Add.
+    ''' RecordChanges runs during InsertUpdateRecord only when this equals AcAddEditEnum.Modify (an edit of a saved city).
     ''' </summary>
     Public AddEdit As Solroza.Banking.CBS.Enums.EnumClass.AcAddEditEnum
     Public Operator_Renamed As Int32
@@ -781,7 +781,7 @@ Public Class bCities
             ' RecordChanges reads the stored values from rsMain.Rows(0), so it has to run before
             ' FillRs overwrites that row with the property values. It also needs a loaded row at
             ' this point, because Rows(0) on an empty table throws.
-            If AddEdit = AcAddEditEnum.Add Then RecordChanges()
+            If AddEdit = AcAddEditEnum.Modify Then RecordChanges()
 
             If UpdateMode = DataUpdateEnum.Insert Then
                 If CheckDuplicateCity(Code) = True Then

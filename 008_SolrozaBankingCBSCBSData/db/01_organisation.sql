@@ -513,3 +513,50 @@ CREATE TABLE Currency (
   PRIMARY KEY (Code)
 )
 GO
+-- Zones (dZones: Code from GetNextCodeNo, saved through UpdateDataTable); Regions.Zone names one.
+CREATE TABLE Zones (
+  Code smallint NOT NULL,
+  Name varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Departments of a branch (dBranchDepartments: Code numbered per branch, max(Code) + 1).
+CREATE TABLE BranchDepartments (
+  Code int NOT NULL,
+  BranchCode int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, BranchCode)
+)
+GO
+-- Organisations and their departments (dOrganizationMaster, dDepartmentMaster; codes given by the user).
+CREATE TABLE OrganizationMaster (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE DepartmentMaster (
+  Code int NOT NULL,
+  OrgCode int NOT NULL,
+  Descr varchar(100),
+  Status smallint,
+  PRIMARY KEY (Code, OrgCode)
+)
+GO
+-- Program options (dOptionList; bUsers.AllowRun reads UserRights and TermRights by position).
+CREATE TABLE OptionList (
+  Code int NOT NULL,
+  FunctionName varchar(100),
+  MenuID smallint,
+  SubMenuID smallint,
+  UserRights varchar(50),
+  TermRights varchar(50),
+  ProgId int,
+  AllowedByBank smallint,
+  AllowOtherBranchDefault smallint,
+  AllowOtherBranch smallint,
+  AllowOfflineDefault smallint,
+  AllowOffiline smallint,
+  PRIMARY KEY (Code)
+)
+GO

@@ -115,7 +115,102 @@ Public Class OrganisationJobTests
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(1))
         Assert.Equal(#12/14/2026#, branch.WorkingDate)
-        Assert.False(branch.GetRecord(2))
+    End Sub
+
+    <Fact>
+    Public Sub J02_ASecondBranchWithItsMastersIsSetUpAndItsChangeLogged()
+        Client.Run(AddressOf MastersScenario)
+    End Sub
+
+    ' Zone, region, state and city found by name or entered; branch 2 entered once and modified on
+    ' every run (the change is logged); its departments, Sunday offs and a program option.
+    ' Branch 1 stays the working branch of the other jobs.
+    Private Shared Sub MastersScenario()
+        Dim zone As New bZones With {.Name = "J02 ZONE"}
+        Dim zoneRows As DataRow() = zone.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'J02 ZONE'")
+        If zoneRows.Length = 0 Then Assert.True(zone.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else zone.Code = CShort(zoneRows(0)("Code"))
+        Assert.True(New bZones().GetRecord(zone.Code))
+
+        Dim region As New bRegions With {.Name = "J02 REGION", .Zone = zone.Code}
+        Dim regionRows As DataRow() = region.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'J02 REGION'")
+        If regionRows.Length = 0 Then Assert.True(region.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else region.Code = CShort(regionRows(0)("Code"))
+        Dim regionBack As New bRegions
+        Assert.True(regionBack.GetRecord(region.Code))
+        Assert.Equal(zone.Code, regionBack.Zone)
+
+        Dim state As New bStates With {.Name = "KARNATAKA", .ShortName = "KA", .Countrycode = 1}
+        Dim stateRows As DataRow() = state.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'KARNATAKA'")
+        If stateRows.Length = 0 Then Assert.True(state.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else state.Code = CShort(stateRows(0)("Code"))
+        Dim city As New bCities
+        Dim cityRows As DataRow() = city.GetCityByState(state.Code).Select("Name = 'BENGALURU'")
+        If cityRows.Length = 0 Then
+            city = New bCities With {.Name = "BENGALURU", .State = state.Code, .Region = region.Code}
+            Assert.True(city.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Else
+            city.Code = CShort(cityRows(0)("Code"))
+        End If
+        Assert.Equal("KARNATAKA", New bCities().GetStateName(CStr(city.Code)))
+        ' A city under a code already taken is refused.
+        Dim twin As New bCities With {.Code = 1, .Name = "MUMBAI AGAIN", .State = 1}
+        Assert.False(twin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0294") & "|", twin.ErrorStr)
+
+        Dim branch As New bBranchMaster
+        Dim exists As Boolean = branch.GetRecord(2)
+        If Not exists Then
+            branch = New bBranchMaster With {.Code = 2, .Name = "BENGALURU BRANCH", .AlphaCode = "BLR", .Address1 = "MG ROAD",
+                .City = "BENGALURU", .CityCode = city.Code, .State = "KARNATAKA", .StateCode = "KA", .RegionCode = region.Code,
+                .WorkingDate = #12/14/2026#, .LastTrnDate = #12/11/2026#, .CurrencyCode = "INR", .CoreBankingStatus = 1,
+                .LastCorrectionOpr = 1, .CorrectedNode = 3}
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(branch.GetRecord(2))
+        End If
+        Dim phone As String = If(branch.Phone1 = "080-1111", "080-2222", "080-1111")
+        Dim oldPhone As String = branch.Phone1
+        branch.Phone1 = phone : branch.AddEdit = EnumClass.AcAddEditEnum.Modify : branch.LastCorrectionOpr = 1 : branch.CorrectedNode = 3
+        Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim branchBack As New bBranchMaster
+        Assert.True(branchBack.GetRecord(2))
+        Assert.Equal("BENGALURU BRANCH", branchBack.Name)
+        Assert.Equal(phone, branchBack.Phone1)
+        Assert.Equal(region.Code, branchBack.RegionCode)
+        Dim log As DataTable = New bChangeHistory().GetChangeHistory(2, "20", 0, 0, #12/14/2026#, #12/14/2026#, 1, 3)
+        Dim change As DataRow = log.Select("NewValue = '" & phone & "'").Last()
+        Assert.Equal(oldPhone, change("OldValue").ToString())
+        Assert.Equal("admin", change("Supervisor"))
+
+        For Each d In {New With {.Descr = "CASH"}, New With {.Descr = "LOANS"}}
+            If New bBranchDepartments().GetBranchDepartmentList(2).Select("Descr = '" & d.Descr & "'").Length = 0 Then
+                Assert.True(New bBranchDepartments With {.BranchCode = 2, .Descr = d.Descr}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+        Next
+        Assert.Equal(2, New bBranchDepartments().GetBranchDepartmentList(2).Rows.Count)
+
+        Dim cal As New bCalender
+        Assert.True(cal.MarkWeeklyOff(2, "1", #1/1/2027#, #1/31/2027#))
+        Assert.True(cal.GetRecordByHolidayDate(2, #1/3/2027#))
+        Assert.Equal(999S, cal.HolidayCode)
+        Assert.True(cal.GetRecordByHolidayDate(2, #1/31/2027#))
+        Assert.False(New bCalender().GetRecordByHolidayDate(2, #1/4/2027#))
+
+        ' A program option open to levels 1-3 at every terminal, and a user of level 4 refused it.
+        Dim opt As New bOptionList
+        Dim mode = If(opt.GetRecord(501), EnumClass.DataUpdateEnum.Update, EnumClass.DataUpdateEnum.Insert)
+        opt.Code = 501 : opt.FunctionName = "BRANCH MASTER" : opt.ProgID = 501 : opt.AllowedByBank = 1
+        opt.UserRights = "1110000000" : opt.TermRights = "1111111111"
+        Assert.True(opt.InsertUpdateRecord(mode))
+        Dim user As New bUsers
+        Assert.True(user.AllowRun(501, 3, 1, 0))
+        Assert.False(user.AllowRun(501, 4, 1, 0))
+        Assert.Equal(user.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0037") & "|", user.ErrorStr)
+
+        ' Running numbers: the next number is one above the counter's value.
+        Dim counter As New bRunningNumbers
+        Assert.True(counter.GetRecord("RECPAYNO"))
+        Assert.Equal(counter.Value + 1, counter.NextNumber(EnumClass.RunningNumbersEnum.RecPayNo))
+        Dim after As New bRunningNumbers
+        Assert.True(after.GetRecord("RECPAYNO"))
+        Assert.Equal(counter.Value + 1, after.Value)
     End Sub
 
     <Fact>
