@@ -91,6 +91,12 @@ Public Class OrganisationJobTests
         Assert.Equal("USER MASTER", menus.GetAllMenus(3, EnumClass.BranchTypeEnum.BranchYN).Select("Code = 2")(0)("FunctionName"))
     End Sub
 
+    ' The code of the master row of that name in the list, entered first when missing.
+    Private Shared Function CodeOf(ByVal list As Func(Of DataTable), ByVal name As String, ByVal insert As Func(Of Boolean)) As Short
+        If list().Select("Name = '" & name & "'").Length = 0 Then Assert.True(insert())
+        Return CShort(list().Select("Name = '" & name & "'")(0)("Code"))
+    End Function
+
     ' The checker as AccountJobTests enters it (level 1).
     Private Shared Function Checker() As Integer
         Dim user As New bUsers
@@ -126,30 +132,18 @@ Public Class OrganisationJobTests
     ' every run (the change is logged); its departments, Sunday offs and a program option.
     ' Branch 1 stays the working branch of the other jobs.
     Private Shared Sub MastersScenario()
-        Dim zone As New bZones With {.Name = "J02 ZONE"}
-        Dim zoneRows As DataRow() = zone.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'J02 ZONE'")
-        If zoneRows.Length = 0 Then Assert.True(zone.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else zone.Code = CShort(zoneRows(0)("Code"))
-        Assert.True(New bZones().GetRecord(zone.Code))
-
-        Dim region As New bRegions With {.Name = "J02 REGION", .Zone = zone.Code}
-        Dim regionRows As DataRow() = region.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'J02 REGION'")
-        If regionRows.Length = 0 Then Assert.True(region.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else region.Code = CShort(regionRows(0)("Code"))
+        Dim zone As Short = CodeOf(Function() New bZones().GetList(EnumClass.myListOptions.AllRecords), "J02 ZONE",
+            Function() New bZones With {.Name = "J02 ZONE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim region As Short = CodeOf(Function() New bRegions().GetList(EnumClass.myListOptions.AllRecords), "J02 REGION",
+            Function() New bRegions With {.Name = "J02 REGION", .Zone = zone}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim regionBack As New bRegions
-        Assert.True(regionBack.GetRecord(region.Code))
-        Assert.Equal(zone.Code, regionBack.Zone)
-
-        Dim state As New bStates With {.Name = "KARNATAKA", .ShortName = "KA", .Countrycode = 1}
-        Dim stateRows As DataRow() = state.GetList(EnumClass.myListOptions.AllRecords).Select("Name = 'KARNATAKA'")
-        If stateRows.Length = 0 Then Assert.True(state.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)) Else state.Code = CShort(stateRows(0)("Code"))
-        Dim city As New bCities
-        Dim cityRows As DataRow() = city.GetCityByState(state.Code).Select("Name = 'BENGALURU'")
-        If cityRows.Length = 0 Then
-            city = New bCities With {.Name = "BENGALURU", .State = state.Code, .Region = region.Code}
-            Assert.True(city.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Else
-            city.Code = CShort(cityRows(0)("Code"))
-        End If
-        Assert.Equal("KARNATAKA", New bCities().GetStateName(CStr(city.Code)))
+        Assert.True(regionBack.GetRecord(region))
+        Assert.Equal(zone, regionBack.Zone)
+        Dim state As Short = CodeOf(Function() New bStates().GetList(EnumClass.myListOptions.AllRecords), "KARNATAKA",
+            Function() New bStates With {.Name = "KARNATAKA", .ShortName = "KA", .Countrycode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim city As Short = CodeOf(Function() New bCities().GetCityByState(state), "BENGALURU",
+            Function() New bCities With {.Name = "BENGALURU", .State = state, .Region = region}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal("KARNATAKA", New bCities().GetStateName(CStr(city)))
         ' A city under a code already taken is refused.
         Dim twin As New bCities With {.Code = 1, .Name = "MUMBAI AGAIN", .State = 1}
         Assert.False(twin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -159,7 +153,7 @@ Public Class OrganisationJobTests
         Dim exists As Boolean = branch.GetRecord(2)
         If Not exists Then
             branch = New bBranchMaster With {.Code = 2, .Name = "BENGALURU BRANCH", .AlphaCode = "BLR", .Address1 = "MG ROAD",
-                .City = "BENGALURU", .CityCode = city.Code, .State = "KARNATAKA", .StateCode = "KA", .RegionCode = region.Code,
+                .City = "BENGALURU", .CityCode = city, .State = "KARNATAKA", .StateCode = "KA", .RegionCode = region,
                 .WorkingDate = #12/14/2026#, .LastTrnDate = #12/11/2026#, .CurrencyCode = "INR", .CoreBankingStatus = 1,
                 .LastCorrectionOpr = 1, .CorrectedNode = 3}
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -173,7 +167,7 @@ Public Class OrganisationJobTests
         Assert.True(branchBack.GetRecord(2))
         Assert.Equal("BENGALURU BRANCH", branchBack.Name)
         Assert.Equal(phone, branchBack.Phone1)
-        Assert.Equal(region.Code, branchBack.RegionCode)
+        Assert.Equal(region, branchBack.RegionCode)
         Dim log As DataTable = New bChangeHistory().GetChangeHistory(2, "20", 0, 0, #12/14/2026#, #12/14/2026#, 1, 3)
         Dim change As DataRow = log.Select("NewValue = '" & phone & "'").Last()
         Assert.Equal(oldPhone, change("OldValue").ToString())
