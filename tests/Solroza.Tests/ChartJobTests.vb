@@ -46,7 +46,8 @@ Public Class ChartJobTests
         Dim rows As DataTable = pattern.GetCurrencyRatePattern(1)
         Assert.Equal("RETAIL", rows.Select("Currency = 'USD'")(0)("Name"))
         Assert.Equal(0.3D, CDec(rows.Select("Currency = 'EUR'")(0)("SellVarianceMinus")))
-        ' The currency-conversion voucher (bTrnCurrencyConversion) needs posting: not part of this test.
+        ' The currency-conversion voucher (bTrnCurrencyConversion) is made by the cashier's receipt and payment
+        ' (bCashierTransactions, J08 cash): not part of this test.
     End Sub
 
     <Fact>
