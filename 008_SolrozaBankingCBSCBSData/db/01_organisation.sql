@@ -545,12 +545,3 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
--- The head office, branch 9999 (starting data): the masters kept bank-wide (zones, regions,
--- states, cities, branches) date their change history with FetchWorkingDate(9999), and users of
--- branch 9999 may log in at any branch. Same working date as the bank and branch 1.
-INSERT INTO BranchMaster (Code, Name, AlphaCode, Address1, City, CityCode, StateCode, State, RegionCode, WorkingDate,
-  LastTrnDate, SystemLock, MaintainanceMode, CurrencyCode, CoreBankingStatus, AllowPostingAtHO, AllowPostingAtBranch,
-  WANConnected, HODesignatedStatus, Holiday, BranchType)
-VALUES (9999, 'HEAD OFFICE', 'HO', 'MAIN ROAD', 'MUMBAI', 1, 'MH', 'MAHARASHTRA', 1, '20261214',
-  '20261211', 0, 0, 'INR', 1, 1, 1, 0, 0, 0, 0)
-GO

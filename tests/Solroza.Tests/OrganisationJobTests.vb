@@ -33,6 +33,8 @@ Public Class OrganisationJobTests
     ' A new teller each run (teller1, teller2, ...): entered by admin, refused at login until the
     ' checker passes it, then logged in on its own terminal with a wrong and the right password.
     Private Shared Sub UserScenario()
+        ' The checker first: the other jobs' tests take user 2 for it.
+        Dim supervisor As Integer = Checker()
         Dim no As Integer = 1
         While New bUsers().GetRecordbyAlphacode("teller" & no)
             no += 1
@@ -53,7 +55,7 @@ Public Class OrganisationJobTests
         Assert.False(twin.IsValid(False))
         Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0024") & "|", twin.ErrorStr)
 
-        login.AuthorisedBy = CStr(Checker())
+        login.AuthorisedBy = CStr(supervisor)
         Assert.True(login.Pass(1))
 
         Dim term As New bTerminals
@@ -132,6 +134,14 @@ Public Class OrganisationJobTests
     ' every run (the change is logged); its departments, Sunday offs and a program option.
     ' Branch 1 stays the working branch of the other jobs.
     Private Shared Sub MastersScenario()
+        ' The head office (branch 9999) first, as ChequeJobTests enters it: the bank-wide masters date
+        ' their change history by its working date.
+        Dim ho As New bBranchMaster
+        If Not ho.GetRecord(9999) Then
+            Assert.True(ho.GetRecord(1))
+            ho.Code = 9999 : ho.Name = "HEAD OFFICE" : ho.AlphaCode = "HO"
+            Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
         Dim zone As Short = CodeOf(Function() New bZones().GetList(EnumClass.myListOptions.AllRecords), "J02 ZONE",
             Function() New bZones With {.Name = "J02 ZONE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim region As Short = CodeOf(Function() New bRegions().GetList(EnumClass.myListOptions.AllRecords), "J02 REGION",
