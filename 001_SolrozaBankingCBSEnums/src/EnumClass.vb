@@ -3674,10 +3674,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum PaidIndEnum
-        Reversed
-        Stoped
-        UnPaid
-        Paid
+        UnPaid = 0
+        Paid = 1
+        Stoped = 2
+        Reversed = 3
     End Enum
 
     Public Enum passentrytype
