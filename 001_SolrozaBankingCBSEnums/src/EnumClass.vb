@@ -1530,7 +1530,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum ChequeBooksIndicator
-        Removed
+        Removed = 9
     End Enum
 
     Public Enum ChequeBookStatusEnum
