@@ -631,6 +631,7 @@ TerminateScript:
             InsertUpdateRecord = objAccountsDB.InsertUpdateRecord(rsMain)
             If InsertUpdateRecord AndAlso blnNewRow AndAlso mvarBaseType <> 11 AndAlso mvarBaseType <> 6 AndAlso Not AccountMaster Is Nothing Then
                 AccountMaster.Acno = mvarAcNo
+                AccountMaster.BranchCode = mvarBranchCode
                 InsertUpdateRecord = AccountMaster.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End If
         Catch ex As Exception
