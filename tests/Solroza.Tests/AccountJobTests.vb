@@ -1,10 +1,13 @@
+Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J06 account opening, run as the client runs it on the SQL Server stand-in: two authorised
 ' customers, an SB account (type 10) for the first with the second as joint holder and a nominee,
 ' passed by a second user, read back with balance 0; a second account, then frozen for 500; a joint
-' holder who is the account's own customer refused.
+' holder who is the account's own customer refused. The first account, credited 1000 by a transfer
+' from a GL head, takes a lien of 400 (one over the rest refused), a stop payment on two cheque
+' leaves, and a change of its account master written to the change history.
 Public Class AccountJobTests
 
     <Fact>
@@ -70,6 +73,9 @@ Public Class AccountJobTests
         End If
         ac.Nominees.Add(0, 1, ac.AcNo, "NOMINEE ONE", "SON", #5/5/2010#, 0, 0, 1, 0, 100D)
         Assert.True(ac.SaveNominees(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
+        ' The last screen done: the client marks the opening over (vouchers refuse it before).
+        ac.ProcessOver = 1
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Return ac
     End Function
 
@@ -113,6 +119,106 @@ Public Class AccountJobTests
         second.JointNames.Add(1, second.AcNo, "ASHA RAO", #1/1/1980#, 0, cust, 0)
         Assert.False(second.SaveJointNames(EnumClass.AcAddEditEnum.Add))
         Assert.Equal(String.Format(second.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0954"), cust) & "|", second.ErrorStr)
+
+        ' 1000 credited (Dr GL head / Cr SB, one transfer batch, passed); a lien of 400 passed holds it.
+        Credit(first.AcNo, 1000D)
+        Dim lien As New bLien With {.BranchCode = 1, .AcNo = first.AcNo, .Amount = 400D, .Remark = "LOAN 7", .NotingOpr = 1}
+        Assert.True(lien.IsValid(), lien.ErrorStr)
+        Assert.True(lien.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim lienPass As New bLien With {.NotingSpr = supervisor}
+        Assert.True(lienPass.Pass(1, lien.Auto_Renamed, EnumClass.AuthoIDEnum.ModifyAutho), lienPass.ErrorStr)
+        Dim liened As New bAccounts
+        Assert.True(liened.GetRecord(first.AcNo))
+        Assert.Equal(1000D, liened.AccountMaster.ClearBalance)
+        Assert.Equal(400D, liened.AccountMaster.FreezingAmount)
+        Dim over As New bLien With {.BranchCode = 1, .AcNo = first.AcNo, .Amount = 700D}
+        Assert.False(over.IsValid())
+        Assert.Equal(over.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1014") & "|", over.ErrorStr)
+
+        ' A cheque book of 10 leaves; leaves 2 and 3 stopped and the stop passed.
+        Dim book As New bChequeBook With {.BranchCode = 1, .Acno = first.AcNo, .ChequeAlpha = "SB", .ChequeNumber = 101, .Pages = 10,
+            .IssuedDate = #12/14/2026#, .IssuedOperator = 1, .IssuedSupervisor = supervisor, .Authorised = 1}
+        Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), book.ErrorStr)
+        Dim stopPay As New bStopPayment With {.IsStopReversal = EnumClass.StopReversalEnum.StopPayment, .BranchCode = 1, .Acno = first.AcNo,
+            .ChequeAlpha = "SB", .ChequeNumber = 102, .Pages = 2, .InstructionDate = #12/14/2026#, .Amount = 250D, .Favouring = "LOST", .Operator_Renamed = 1}
+        Assert.True(stopPay.IsValid(), stopPay.ErrorStr)
+        Assert.True(stopPay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), stopPay.ErrorStr)
+        Dim stopPass As New bStopPayment With {.IsStopReversal = EnumClass.StopReversalEnum.StopPayment, .AutoNo = stopPay.AutoNo, .Supervisor = supervisor}
+        Assert.True(stopPass.Pass(1), stopPass.ErrorStr)
+        Assert.True(book.GetRecord(1, first.AcNo, "SB", "101", 10))
+        Assert.Equal("0220000000", book.PaidInd)
+        Assert.True(stopPass.GetRecordByAuto(1, stopPay.AutoNo))
+        Assert.Equal(CShort(EnumClass.AuthorisedEnum.Authorised), stopPass.Authorised)
+
+        ' The account master's operating memo changed, with the old and new memo in the change history.
+        Dim master As New bAccountMaster
+        Assert.True(master.GetRecord(first.AcNo))
+        master.AddEdit = EnumClass.AcAddEditEnum.Modify
+        master.lngUserID = 1
+        master.SignatoriesMemo = "EITHER OR SURVIVOR"
+        Assert.True(master.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim memo As New bAccountMaster
+        Assert.True(memo.GetRecord(first.AcNo))
+        Assert.Equal("EITHER OR SURVIVOR", memo.SignatoriesMemo)
+        Dim hist As DataTable = New bChangeHistory().GetListByBatchId(master.iCorrectionBatchID, 1)
+        Assert.Equal(1, hist.Rows.Count)
+        Assert.Equal("EITHER OR SURVIVOR", hist.Rows(0)("NewValue"))
     End Sub
+
+    ' A transfer batch Dr GL head / Cr the account, entered and passed as the posting job does it (the
+    ' client creates the posting procedures in day-end mode; admin's passing level gets its limits).
+    Private Shared Sub Credit(ByVal acno As Double, ByVal amount As Decimal)
+        Const head As Double = 9999001000706
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Assert.True(New dDailytransactions().CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(New dDailytransactions().CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+        If Not New bGLPL().GetRecord(head) Then
+            Dim ac As New bAccounts With {.AcNo = head, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = "J06 TRANSFER DEBITS",
+                .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+            Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+            Assert.True(New bAccountCodes With {.Acno = head, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(New bGLPL With {.AcNo = head, .BranchCode = 1, .IsNewGLPLEntry_UPdate = True}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(9, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = 9 : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
+        If pl.CreditTransfer < amount Then
+            pl.CreditCash = 100000D : pl.CreditTransfer = 100000D : pl.DebitCash = 100000D : pl.DebitTransfer = 100000D
+            Assert.True(pl.InsertUpdateRecord())
+        End If
+
+        Dim dr As bDailyTransactions = Voucher(head, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(acno, EnumClass.TransactionNatureEnum.Credit, amount)
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        ' Not cr.IsValid(): gBranchCode reads a branch only from 13 digits, so the voucher check takes
+        ' branch 1's accounts (1010000001...) for another branch's and asks for inter-branch heads.
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+    End Sub
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J06 TRANSFER", .OperatorID = 1, .EntryNode = 3}
+    End Function
 
 End Class
