@@ -1,0 +1,223 @@
+-- Budget, KPI (J34), CMS collections (J36) and passbook printing (J35): the masters these jobs keep.
+-- Plain SQL Server DDL (this file is loaded through the SQL Server stand-in, not a real server);
+-- columns and types as the business classes (007 b*.vb) and data classes (008 d*.vb) name them.
+-- A primary key on every table that DataCommon.UpdateDataTable saves; IDENTITY where FillRs never
+-- writes the key and leaves the numbering to the server.
+
+-- Budget groups (bBudgetGroupMaster): FillRs leaves BudgetGroupId alone; Status 9 = deleted.
+CREATE TABLE BudgetGroupMaster (
+  BudgetGroupId int IDENTITY(1,1) NOT NULL,
+  BudgetGroupName varchar(100),
+  BalanceSheetType smallint,
+  BudgetMainGrpcode int,
+  Opr smallint,
+  Spr smallint,
+  Status smallint,
+  Authorised smallint,
+  EntryDate datetime,
+  PRIMARY KEY (BudgetGroupId)
+)
+GO
+-- Budget heads of a group (bBudgetMaster): FillRs leaves BudgetId alone; Status 9 = deleted.
+CREATE TABLE BudgetMaster (
+  BudgetId int IDENTITY(1,1) NOT NULL,
+  BudgetGroupId int,
+  BudgetName varchar(100),
+  Opr smallint,
+  Spr smallint,
+  Status smallint,
+  Authorised smallint,
+  EntryDate datetime,
+  PRIMARY KEY (BudgetId)
+)
+GO
+-- A branch's budget for a year per head (bBudgetPraposal); the client numbers BudgetDetailId
+-- with GetNextAutoNo. PlusMinus 0 = increase, 1 = decrease.
+CREATE TABLE BudgetDetails (
+  BudgetDetailId int NOT NULL,
+  BranchCode int,
+  BudgetYear int,
+  BudgetId int,
+  PrevYearBudget money,
+  CurrYearApprovedBudget money,
+  CurrYearUtilizedBudgetMonth smallint,
+  CurrYearUtilizedBudget money,
+  CurrYearRemainingMonths smallint,
+  CurrYearRemainingMonthsBudget money,
+  CurrYearActualBudget money,
+  IncreaseDecrease money,
+  IncreaseDecreaseReason varchar(255),
+  NextYearEstimatedBudget money,
+  NextYearApprovedBudget money,
+  ApprovalRemarks varchar(255),
+  PlusMinus int,
+  Opr smallint,
+  Spr smallint,
+  Status smallint,
+  Authorised smallint,
+  EntryDate datetime,
+  PRIMARY KEY (BudgetDetailId)
+)
+GO
+-- Performance indicators (bKPIMst); dKPIMst numbers Code; Status 9 = deleted.
+CREATE TABLE KPIMst (
+  Code int NOT NULL,
+  Description varchar(100),
+  Frequency smallint,
+  IndustryDate datetime,
+  LastUpToDate datetime,
+  Status smallint,
+  EntryDate datetime,
+  EntryOpr int,
+  EntryNode int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Values of an indicator per factor (bKPIEntry); dKPIEntry numbers Code.
+CREATE TABLE KPIEntry (
+  Code bigint NOT NULL,
+  KPIMstCode int,
+  KPIFactor int,
+  Desirable smallint,
+  Unit smallint,
+  Industryvalue decimal(18,4),
+  Ourvalue decimal(18,4),
+  Status smallint,
+  EntryDate datetime,
+  EntryOpr int,
+  EntryNode int,
+  PRIMARY KEY (Code)
+)
+GO
+-- CMS collection agents (bCMSCollAgentMast): the client numbers CollectionAgentCode with AutoNo;
+-- Authorised 1 once passed, Status 9 = rejected/deleted.
+CREATE TABLE CMSCollAgentMst (
+  CollectionAgentCode int NOT NULL,
+  CustomerNumber int,
+  CommissionCreditAcno numeric(18,0),
+  CommissionCurrency varchar(10),
+  Remark varchar(255),
+  OpenDate datetime,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  EntryTime datetime,
+  AuthoNode int,
+  AuthoTime datetime,
+  Authorised smallint,
+  Status smallint,
+  CorrectionOpr int,
+  CorrectionSpr int,
+  PRIMARY KEY (CollectionAgentCode)
+)
+GO
+-- CMS pickup points (bCMSPickupPointMst): the client numbers Code with AutoNo.
+CREATE TABLE CMSPickupPointMst (
+  Code int NOT NULL,
+  Name varchar(100),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  City int,
+  FromTime datetime,
+  ToTime datetime,
+  PickUpCash int,
+  PickUpClg int,
+  PickUpTrf int,
+  ContactName varchar(100),
+  ContactPhone varchar(30),
+  ContactMobile varchar(30),
+  ContactEmail varchar(100),
+  ContactFax varchar(30),
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  EntryTime datetime,
+  AuthoNode int,
+  AuthoTime datetime,
+  Authorised smallint,
+  Status smallint,
+  CorrectionOpr int,
+  CorrectionSpr int,
+  PRIMARY KEY (Code)
+)
+GO
+-- A day's collection of an agent at a pickup point (bCMSDailyCollection); the data layer numbers
+-- BatchID. The *Status columns follow the posting of each kind (dCMSCollectionTrans).
+CREATE TABLE CMSDailyCollection (
+  BatchID int NOT NULL,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  CollAgentCode int,
+  PickupPointCode int,
+  CollDate datetime,
+  CashVouchers int,
+  CashAmount money,
+  CashStatus smallint,
+  ClgVouchers int,
+  ClgAmount money,
+  ClgStatus smallint,
+  TrfVouchers int,
+  TrfAmount money,
+  TrfStatus smallint,
+  OCCVouchers int,
+  OCCAmount money,
+  OCCStatus smallint,
+  Authorised smallint,
+  Status smallint,
+  EntryOpr int,
+  EntrySpr int,
+  EntryNode int,
+  EntryDate datetime,
+  EntryAuthoNode int,
+  EntryAuthoDate datetime,
+  PRIMARY KEY (BatchID)
+)
+GO
+-- Passbook issued for an account (bPassBook): pages, lines printed, last printing.
+CREATE TABLE PassBook (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  PassBookType varchar(10),
+  PassBookIssued smallint,
+  TotalPassBookIssued smallint,
+  PassBookFormat smallint,
+  PassBookPages smallint,
+  CurrentPage smallint,
+  LinesPrinted smallint,
+  LastPrintedDate datetime,
+  PRIMARY KEY (Acno, DepositNumber)
+)
+GO
+-- Reprints of a voucher (bVoucherRePrintHistory); dVoucherRePrintHistory numbers Auto.
+CREATE TABLE VoucherRePrintHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Type int,
+  Opr int,
+  EntryNode int,
+  EntryTime datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Special particulars of a voucher (bTrnSPL), joined by the party statement for the cheque number.
+CREATE TABLE TrnSpl (
+  TrnNo int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  ScrollID int,
+  Particulars varchar(2000),
+  Status smallint,
+  CorrAcNo numeric(18,0),
+  MOFParticulars varchar(255),
+  CorrAcName varchar(100),
+  CorrBranchCode int,
+  CorrBranchName varchar(100),
+  ChequeNo int,
+  MOFCurrencyCode varchar(10),
+  MOFAmount money,
+  MOFDiffAmt money,
+  PRIMARY KEY (TrnNo, TrnDate, BranchCode)
+)
+GO

@@ -1,0 +1,282 @@
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J34 budget and KPI, J36 CMS collections and J35 passbook, statement and voucher reprint log, run as
+' the client runs them on the SQL Server stand-in with the database folder's starting data (branch 1,
+' user admin = 1).
+Public Class ReturnsJobTests
+
+    <Fact>
+    Public Sub ABudgetGroupWithTwoHeadsIsBudgetedForAYearAndKPIValuesAreEntered()
+        Client.Run(AddressOf BudgetScenario)
+    End Sub
+
+    Private Shared Sub BudgetScenario()
+        ' A group numbered as the client shows it (GetNextAutoNo), the server numbering the row.
+        Dim group As New bBudgetGroupMaster
+        Dim groupId As Integer = group.GetNextAutoNo()
+        group.BudgetGroupName = "OFFICE EXPENSES" : group.BudgetMainGrpcode = 1 : group.Opr = 1 : group.EntryDate = #12/14/2026#
+        Assert.True(group.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim groupBack As New bBudgetGroupMaster
+        Assert.True(groupBack.GetRecord(groupId))
+        Assert.Equal("OFFICE EXPENSES", groupBack.BudgetGroupName)
+
+        ' Two heads of the group, each budgeted for 2027 at branch 1.
+        Dim heads As New List(Of Integer)
+        For Each item In {Tuple.Create("STATIONERY", 120000D), Tuple.Create("ELECTRICITY", 480000D)}
+            Dim head As New bBudgetMaster
+            Dim headId As Integer = head.GetNextAutoNo()
+            head.BudgetGroupId = groupId : head.BudgetName = item.Item1 : head.Opr = 1 : head.EntryDate = #12/14/2026#
+            Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            heads.Add(headId)
+
+            Dim prop As New bBudgetPraposal
+            prop.BudgetDetailId = prop.GetNextAutoNo()
+            prop.BranchCode = 1 : prop.BudgetYear = 2027 : prop.BudgetId = headId
+            prop.PrevYearBudget = item.Item2 - 20000D : prop.CurrYearApprovedBudget = item.Item2
+            prop.IncreaseDecrease = 20000D : prop.PlusMinus = 0 : prop.IncreaseDecreaseReason = "NEW BRANCH"
+            prop.NextYearEstimatedBudget = item.Item2 + 20000D : prop.Opr = 1 : prop.EntryDate = #12/14/2026#
+            Assert.True(prop.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim list As DataTable = New bBudgetMaster().GetListForBudgetGroup(groupId)
+        Assert.Equal(heads, list.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("BudgetId"))).ToList())
+
+        Dim back As New bBudgetPraposal
+        Assert.True(back.GetRecord(2027, 1, heads(1)))
+        Assert.Equal(480000D, CDec(back.CurrYearApprovedBudget))
+        Assert.Equal(500000D, CDec(back.NextYearEstimatedBudget))
+        Assert.Equal("NEW BRANCH", back.IncreaseDecreaseReason)
+        Assert.False(New bBudgetPraposal().GetRecord(2028, 1, heads(1)))
+
+        ' A deleted head leaves the group's list; the group itself leaves the list of groups.
+        Call New bBudgetMaster().DeleteBudget(heads(0))
+        Assert.Equal(1, New bBudgetMaster().GetListForBudgetGroup(groupId).Rows.Count)
+        Call New bBudgetGroupMaster().DeleteBudgetGroup(groupId)
+        Assert.Equal(0, New bBudgetGroupMaster().GetListByMainGroupcode(1).Select("BudgetGroupId = " & groupId).Length)
+
+        ' A KPI numbered by the data layer, with our and the industry's value for two factors.
+        Dim kpi As New bKPIMst With {.Description = "COST OF DEPOSITS", .Frequency = 4, .IndustryDate = #12/1/2026#,
+                                     .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+        Assert.True(kpi.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(kpi.Code > 0)
+        For factor As Integer = 1 To 2
+            Dim entry As New bKPIEntry With {.KPIMstCode = kpi.Code, .KPIFactor = factor, .Desirable = 1, .Unit = 1,
+                                             .Industryvalue = 5.25D * factor, .Ourvalue = 4.75D * factor,
+                                             .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+            Assert.True(entry.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim value As New bKPIEntry
+        Assert.True(value.GetRecord(kpi.Code, 2))
+        Assert.Equal(9.5D, value.Ourvalue)
+        Assert.Equal(10.5D, value.Industryvalue)
+        Dim kpiBack As New bKPIMst
+        Assert.True(kpiBack.GetRecord(kpi.Code))
+        Assert.Equal("COST OF DEPOSITS", kpiBack.Description)
+
+        ' An indicator that does not exist comes back with the code's own message.
+        Dim missing As New bKPIMst
+        Assert.False(missing.GetRecord(kpi.Code + 1000))
+        Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.ErrorStr)
+    End Sub
+
+    <Fact>
+    Public Sub ACMSAgentAndPickupPointArePassedAndTheirDailyCollectionsEnteredAndAuthorised()
+        Client.Run(AddressOf CollectionScenario)
+    End Sub
+
+    Private Shared Sub CollectionScenario()
+        ' The agent is a corporate customer of the bank (J05).
+        Dim custNo As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = custNo, .CustomerBaseType = EnumClass.CustomerTypesEnum.Corporate,
+            .CustomerType = EnumClass.CustomerTypesEnum.Corporate - 4S, .BranchCode = 1, .Name = "SWIFT COURIERS", .OpenDate = #12/14/2026#, .OperatorID = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim agent As New bCMSCollAgentMast
+        Dim agentNo As Integer = agent.AutoNo()
+        agent.CollectionAgentCode = agentNo : agent.CustomerNumber = custNo : agent.CommissionCurrency = "INR"
+        agent.Remark = "CITY CASH PICKUP" : agent.OpenDate = #12/14/2026# : agent.OperatorId = 1 : agent.EntryNode = 3 : agent.EntryTime = Now
+        Assert.True(agent.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim point As New bCMSPickupPointMst
+        Dim pointNo As Integer = point.AutoNo()
+        point.Code = pointNo : point.Name = "DOCK GATE" : point.Add1 = "PORT ROAD" : point.City = 1 : point.PickUpCash = 1
+        point.ContactName = "R DAS" : point.OperatorId = 1 : point.EntryNode = 3 : point.EntryTime = Now
+        Assert.True(point.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate))
+        Assert.True(New bCMSCollAgentMast().Pass(agentNo, 2, 3, 0))
+        Assert.True(New bCMSPickupPointMst().Pass(pointNo, 2, 3, 0))
+        Dim agentBack As New bCMSCollAgentMast
+        Assert.True(agentBack.GetRecord(agentNo))
+        Assert.Equal(1, agentBack.Authorised)
+        Assert.Equal(custNo, agentBack.CustomerNumber)
+
+        ' Two days' collections: cash, then cash and clearing; both wait for authorisation.
+        Dim batches As New List(Of Integer)
+        For Each day As Date In {#12/14/2026#, #12/15/2026#}
+            Dim coll As New bCMSDailyCollection With {.BranchCode = 1, .CurrencyCode = "inr", .CollAgentCode = agentNo,
+                .PickupPointCode = pointNo, .CollDate = day, .CashVouchers = 4, .CashAmount = 10000D,
+                .EntryOpr = 1, .EntryNode = 3, .EntryDate = #12/14/2026#}
+            If day = #12/15/2026# Then coll.ClgVouchers = 2 : coll.ClgAmount = 7500D
+            Assert.True(coll.IsValid(), coll.ErrorStr)
+            Assert.True(coll.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            batches.Add(coll.BatchID)
+        Next
+        Dim pending = New bCMSDailyCollection().GetUnAuthoEntryList(1).Rows.Cast(Of DataRow).Where(Function(r) CInt(r("CollAgent")) = agentNo)
+        Assert.Equal(batches, pending.Select(Function(r) CInt(r("BatchID"))).ToList())
+        Assert.Equal("SWIFT COURIERS", pending.First()("AgentName"))
+
+        ' The entering operator may not pass his own entry; another passes both.
+        Dim own As New bCMSDailyCollection
+        Assert.False(own.Pass(batches(0), 1, 3))
+        Assert.Equal(own.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0586"), own.ErrorStr)
+        For Each batch As Integer In batches
+            Assert.True(New bCMSDailyCollection().Pass(batch, 2, 4))
+        Next
+        Dim back As New bCMSDailyCollection
+        Assert.True(back.GetRecord(batches(1)))
+        Assert.Equal(1S, back.Authorised)
+        Assert.Equal(2S, back.EntrySpr)
+        Assert.Equal("INR", back.CurrencyCode)
+        Assert.Equal(7500D, back.ClgAmount)
+        Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1).Select("CollAgent = " & agentNo).Length)
+    End Sub
+
+    <Fact>
+    Public Sub AnSbAccountGetsAPassbookAHeadItsStatementOfThreeCreditsAndAReprintIsLogged()
+        Client.Run(AddressOf StatementScenario)
+    End Sub
+
+    Private Shared Sub StatementScenario()
+        Dim acno As Double = OpenSb("LATA IYER")
+        Dim book As New bPassBook With {.BranchCode = 1, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
+            .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
+        Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim printed As New bPassBook
+        Assert.True(printed.GetRecord(acno, 0))
+        printed.LinesPrinted = 3 : printed.LastPrintedDate = WorkingDate
+        Assert.True(printed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim bookBack As New bPassBook
+        Assert.True(bookBack.GetRecord(acno, 0))
+        Assert.Equal(3S, bookBack.LinesPrinted)
+        Assert.Equal(20S, bookBack.PassBookPages)
+
+        ' Three credits to a GL head in one transfer scroll, passed (as J07 posts them); the day's
+        ' statement of the head runs its balance on by each credit.
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J35 SALARIES PAYABLE")
+        OpenHead(CrHead, "J35 SALARY CLEARING")
+        SetPassingLimit(9, 100000D)
+        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        For Each amount As Decimal In {100D, 200D, 300D}
+            Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+            cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+            Assert.True(cr.IsValid(), cr.ErrorStr)
+            Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Next
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+
+        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1, WorkingDate, CLng(CrHead), CLng(CrHead), WorkingDate, WorkingDate, 0, False, 3, False, 0, 1)
+        Dim rows = stmt.Rows.Cast(Of DataRow).ToList()
+        Dim amounts = rows.Select(Function(r) CDec(r("Amount"))).ToList()
+        Assert.Equal({100D, 200D, 300D}, amounts.Distinct().OrderBy(Function(a) a).ToArray())
+        Assert.Equal(CDec(rows(0)("opbal")) + amounts.Sum(), CDec(rows.Last()("Balance")))
+        Assert.All(rows, Sub(r) Assert.Equal("By - ", Left(CStr(r("Particulars")), 5)))
+        Assert.EndsWith("J35 SALARY", CStr(rows(0)("Particulars")))
+
+        ' A voucher reprinted is logged; a log entry that does not exist comes back with the code's message.
+        Dim reprint As New bVoucherRePrintHistory With {.Acno = acno, .Type = 1, .Opr = 1, .EntryNode = 3, .EntryTime = Now}
+        Assert.True(reprint.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim reprintBack As New bVoucherRePrintHistory
+        Assert.True(reprintBack.GetRecord(reprint.Auto))
+        Assert.Equal(acno, reprintBack.Acno)
+        Dim missing As New bVoucherRePrintHistory
+        Assert.False(missing.GetRecord(reprint.Auto + 1000))
+        Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.strError)
+    End Sub
+
+    Private Const DrHead As Double = 9999001003501
+    Private Const CrHead As Double = 9999001003502
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode (as J07).
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' A GL head of type 1 with its statistical codes and GL/PL row (as J07 opens one).
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = name,
+            .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno : head.BranchCode = 1 : head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' The passing level's limits for branch 1's grade (as J07 sets them).
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
+        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J35 SALARY", .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+    ' An authorised customer and an SB account (type 10) for it, passed by a second user (as J06 opens one).
+    Private Shared Function OpenSb(ByVal name As String) As Double
+        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("checker") Then
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("checker"))
+        End If
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = user.Code, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+End Class
