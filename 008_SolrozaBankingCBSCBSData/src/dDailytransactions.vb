@@ -597,15 +597,16 @@ Partial Public Class dDailytransactions
     End Sub
 
     ''' <summary>
-    ''' The vouchers of one transfer scroll entered at lgBranchId, in entry order, with zero
+    ''' The transfer vouchers (Type 3) of one transfer scroll entered at lgBranchId (cash scrolls are
+    ''' numbered apart and may carry the same number), in entry order, with zero
     ''' columns for the exchange/commission figures the business layer fills in. Deletion_ID 0
     ''' gives the live vouchers; any other value gives those whose status is that value.
     ''' </summary>
     Public Function GetTrnLstForTransferByScroll(ByVal lgScrollId As Integer, ByVal lgBranchId As Integer, Optional ByVal Deletion_ID As Short = 0) As DataTable
         Try
             Return OpenParamTable(TableName, "select d.*, 0.0 as cmexch, 0.0 as commission, 0.0 as serviceTax, 0.0 as LockerPenal, 0.0 as MOFCrDiffAmt, 0.0 as MOFDrDiffAmt" &
-                                  " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and " & GetIsNullForSQL() & "(d.status,0)=@p2 order by d.auto",
-                                  lgScrollId, lgBranchId, Deletion_ID)
+                                  " from dailytransactions d where d.scrollid=@p0 and d.transactioncode=@p1 and " & GetIsNullForSQL() & "(d.status,0)=@p2 and d.type=@p3 order by d.auto",
+                                  lgScrollId, lgBranchId, Deletion_ID, CInt(TransactionTypeEnum.Transfer))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTrnLstForTransferByScroll", g_modName, True)
         End Try
