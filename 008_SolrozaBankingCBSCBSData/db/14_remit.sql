@@ -1,0 +1,125 @@
+-- Remittances (J13): demand draft parameters, DD/PO stock, paid drafts. Plain SQL Server DDL; columns and
+-- types as the remittance classes (bRemitParameters, bRemitBrParameters, bDDPOStock, bDDPaid) and their data
+-- classes name them. TrnRemitDetails stands in 07_posting.sql. Batches are split on lines holding just GO.
+
+-- Head-office settings per remittance type and GL account (dRemitParameters: where type = t and accountcode = a).
+CREATE TABLE RemitParameters (
+  Type smallint NOT NULL,
+  AccountCode numeric(18,0) NOT NULL,
+  Description varchar(100),
+  CommissionPLAC numeric(18,0),
+  ExchangePLAC numeric(18,0),
+  SubTrCode varchar(5),
+  CancelAccountNo numeric(18,0),
+  CancelCharges money,
+  CancelChargesPLAc numeric(18,0),
+  GenerateCancelEntry smallint,
+  PANforCashAmount money,
+  ProtectionNoApplicable smallint,
+  BranchwiselimitCheck smallint,
+  HYBaltransferToHO smallint,
+  BCLapsePeriod int,
+  BCLapseGLAccountNo numeric(18,0),
+  CreditSchNo varchar(10),
+  DebitSchNo varchar(10),
+  DDBCPrintReq smallint,
+  TRFLimitForPAN money,
+  IsPayslip bit,
+  ProtectionNoAtPrint tinyint,
+  CheckTrndateForPay tinyint,
+  PRIMARY KEY (Type, AccountCode)
+)
+GO
+
+-- Branch settings of the same type and account (dRemitBrParameters: where branchcode, type, accountcode).
+CREATE TABLE RemitBrParameters (
+  BranchCode int NOT NULL,
+  Type smallint NOT NULL,
+  AccountCode numeric(18,0) NOT NULL,
+  InstrumentAlpha varchar(6),
+  InstrumentNumber int,
+  AdviceAlpha varchar(6),
+  AdviceNumber int,
+  AlpahSeriesEntry smallint,
+  MinIssueAmount money,
+  MaxIssueAmount money,
+  PreviousSoldDate datetime,
+  PreviousPaidDate datetime,
+  PreviousSoldSummation money,
+  PreviousPaidSummation money,
+  SoldDate datetime,
+  PaidDate datetime,
+  SoldSummation money,
+  PaidSummation money,
+  MaxAmountCashIssue money,
+  MaxAmountCashWithdraw money,
+  CommencementDate datetime,
+  ProtectionNo int,
+  HOOpeningBal money,
+  HOClosingBal money,
+  BalanceDate datetime,
+  PRTFileName varchar(100),
+  BrInstrIssueAmount money,
+  AskInstruNoWhileEntry smallint,
+  NoCorrectionAfterPrint smallint,
+  PayAbleGLAcNo numeric(18,0),
+  AllowIssueSameBranch smallint,
+  AllowFewDetails smallint,
+  PRIMARY KEY (BranchCode, Type, AccountCode)
+)
+GO
+
+-- HO stock of DD/PO leaves, one row per series range (dDDPOStock: Auto = next auto number).
+CREATE TABLE DDPOStock (
+  Auto int NOT NULL PRIMARY KEY,
+  DDPOInd smallint,
+  Series varchar(6),
+  StartingNo int,
+  EndingNo int,
+  Operator int,
+  EntryDate datetime,
+  Authorised smallint,
+  Status smallint,
+  Supervisor int,
+  AuthoDate datetime,
+  SeriesOver smallint
+)
+GO
+
+-- Ranges sent from HO stock to a branch (dDDPOBranchStock).
+CREATE TABLE DDPOBranchStock (
+  Auto int NOT NULL PRIMARY KEY,
+  BranchCode int,
+  DDPOAuto int,
+  DDPOInd smallint,
+  Series varchar(6),
+  StartingNo int,
+  EndingNo int,
+  DispatchOpr int,
+  DispatchSpr int,
+  DispatchEntryDate datetime,
+  DispatchAuthoDate datetime,
+  DispatchAuthorised smallint,
+  ReceivedOpr int,
+  ReceivedSpr int,
+  ReceivedEntryDate datetime,
+  ReceivedAuthoDate datetime,
+  ReceivedAuthorised smallint,
+  Status smallint,
+  SeriesOver smallint
+)
+GO
+
+-- Drafts paid (dDDPaid: where acno, alphacode, instrumentnumber).
+CREATE TABLE DDPaid (
+  Acno numeric(18,0) NOT NULL,
+  AlphaCode varchar(6) NOT NULL,
+  InstrumentNumber int NOT NULL,
+  BranchCode int,
+  Bank smallint,
+  RemitBranchCode int,
+  Amount money,
+  PaidDate datetime,
+  PRIMARY KEY (Acno, AlphaCode, InstrumentNumber)
+)
+GO

@@ -1,0 +1,242 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J13 remittances, run as the client runs them on the SQL Server stand-in with the database folder's
+' starting data (branch 1 working on 14-Dec-2026): the DD payable head with its remittance parameters,
+' a range of DD leaves taken into HO stock, sent to branch 1 and received; two drafts issued from an SB
+' account by transfer and passed, the first paid.
+Public Class RemittanceJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const DDHead As Double = 9999001001301
+    Private Const FundHead As Double = 9999001001302
+    Private Const Series As String = "J13"
+    ' The code reads an account's branch from the top of a 13-digit number (gBranchCode), so the drafts
+    ' are issued at a branch of four digits, entered once as a copy of branch 1.
+    Private Const Br As Integer = 1013
+
+    <Fact>
+    Public Sub DraftsAreIssuedFromAnSbAccountAndOneIsPaid()
+        Client.Run(AddressOf DraftScenario)
+    End Sub
+
+    Private Shared Sub DraftScenario()
+        CreatePostingProcedures()
+        CopyBranch(9999, "HEAD OFFICE", "HO")
+        CopyBranch(Br, "J13 BRANCH", "J13")
+        SetPassingLimit(9, 100000D)
+        OpenHead(DDHead, "J13 DRAFTS PAYABLE")
+        OpenHead(FundHead, "J13 FUNDING")
+        DraftParameters()
+        Dim first As Integer = DraftStock()
+
+        FirstEntryByTransfer()
+        Dim sb As Double = OpenSb("ASHA RAO")
+        Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 20000D, Nothing), Br), fund.ErrorStr)
+
+        ' A draft without its payee is refused by the code's own check.
+        Dim nil As bDailyTransactions = Voucher(DDHead, EnumClass.TransactionNatureEnum.Credit, 5000D)
+        nil.VoucherType = EnumClass.VoucherTypesEnum.DemandDraft
+        nil.RemitDetails = Draft(first, "")
+        Assert.False(nil.IsValid())
+        Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0195") & "|", nil.ErrorStr)
+
+        Dim dd0 As New bGLPL
+        Assert.True(dd0.GetRecord(DDHead))
+        For i As Integer = 0 To 1
+            Dim dd As bTrnRemitDetails = Draft(first + i, "KIRAN TRADERS")
+            Dim scroll As Integer = Transfer(sb, DDHead, 5000D, dd)
+            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, Br), autho.ErrorStr)
+            ' The draft is printed.
+            Dim printed As New bTrnRemitDetails
+            Assert.True(printed.GetRecord(Br, WorkingDate, dd.AutoID))
+            printed.PrintStatus = 1 : printed.PrintedBy = 1
+            Assert.True(printed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        Dim dd1 As New bGLPL
+        Assert.True(dd1.GetRecord(DDHead))
+        Assert.Equal(dd0.ClearBalance + 10000D, dd1.ClearBalance)
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(10000D, ac.AccountMaster.ClearBalance)
+        Dim issued As New bTrnRemitDetails
+        Dim amount As Decimal
+        Assert.True(issued.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first, WorkingDate, amount))
+        Assert.Equal(5000D, amount)
+        Assert.Equal("KIRAN TRADERS", issued.Favouring)
+
+        ' The first draft is paid at branch 1, on which it is drawn.
+        Dim paid As New bDDPaid With {.BranchCode = 1, .Acno = DDHead, .AlphaCode = Series, .InstrumentNumber = first,
+            .RemitBranchCode = Br, .Amount = 5000D, .PaidDate = WorkingDate}
+        Assert.True(paid.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim check As New bDDPaid
+        Assert.True(check.GetRecordForDDNo(Br, Series, first))
+        Assert.Equal(5000D, check.Amount)
+        Assert.False(New bDDPaid().GetRecordForDDNo(Br, Series, first + 1))
+    End Sub
+
+    ' The DD payable head under the demand draft parameters of head office and of branch 1, entered once.
+    Private Shared Sub DraftParameters()
+        If Not New bRemitParameters().GetRecord(0, EnumClass.RemittanceParam.DDByBranch, DDHead) Then
+            Dim p As New bRemitParameters With {.RemitType = EnumClass.RemittanceParam.DDByBranch, .AccountCode = DDHead,
+                .Description = "J13 DEMAND DRAFTS", .SUBTRCODE = "DD"}
+            Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), p.ErrorStr)
+        End If
+        If Not New bRemitBrParameters().GetRecord(Br, EnumClass.RemittanceParam.DDByBranch, DDHead) Then
+            Dim bp As New bRemitParameters With {.RemitType = EnumClass.RemittanceParam.DDByBranch, .AccountCode = DDHead}
+            With bp.RemitBrParam
+                .BranchCode = Br : .InstrumentAlpha = Series : .MinIssueAmount = 1 : .MaxIssueAmount = 100000D
+                .MaxAmountCashIssue = 50000D : .MaxAmountCashWithdraw = 50000D : .CommencementDate = WorkingDate
+            End With
+            Assert.True(bp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bp.ErrorStr)
+        End If
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        If branch.CanIssueDD = 0 Then
+            branch.CanIssueDD = 1
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+    End Sub
+
+    ' Ten new DD leaves (after those of earlier runs) into HO stock, passed, sent to branch 1 and
+    ' received there; gives the first leaf.
+    Private Shared Function DraftStock() As Integer
+        Dim start As Integer = New dDDPOStock().GetRecord(0, "select * from ddpostock where series='" & Series & "'").Rows.Count * 10 + 1
+        Dim ho As New bDDPOStock With {.DDPOInd = 1, .Series = Series, .StartingNo = start, .EndingNo = start + 9, .Operator_Renamed = 1}
+        Assert.True(ho.IsValid(), ho.ErrorStr)
+        Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(ho.GetRecordBySeries_No(1, Series, start))
+        Assert.True(New bDDPOStock().PassReject(ho.Auto_Renamed, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Dim bs As New bDDPOBranchStock With {.BranchCode = Br, .DDPOInd = 1, .Series = Series, .StartingNo = start, .EndingNo = start + 9, .DispatchOpr = 1}
+        Assert.True(bs.IsValid(), bs.ErrorStr)
+        Assert.True(bs.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim auto As Integer = bs.Auto_Renamed
+        Assert.True(New bDDPOBranchStock().PassReject(1, auto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.True(New bDDPOBranchStock().MarkAsStockReceived(auto, 1, 1))
+        Assert.True(New bDDPOBranchStock().PassReject(2, auto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.True(bs.GetRecord(auto))
+        Assert.Equal(1S, bs.ReceivedAuthorised)
+        Return start
+    End Function
+
+    ' The draft's details as the client's DD issue screen fills them.
+    Private Shared Function Draft(ByVal number As Integer, ByVal favouring As String) As bTrnRemitDetails
+        Return New bTrnRemitDetails With {.InstrumentAlpha = Series, .InstrumentNumber = number, .Favouring = favouring,
+            .RemmiterName = "ASHA RAO", .RemBranchCode = 1, .ModuleType = EnumClass.ModuleTypesEnum.DemandDraft}
+    End Function
+
+    ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher.
+    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails) As Integer
+        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
+        If dd IsNot Nothing Then
+            ' The draft's details are saved with the voucher at data entry.
+            cr.VoucherType = EnumClass.VoucherTypesEnum.DemandDraft
+            cr.TrnProcessType = EnumClass.TransProcessEnum.DataEntry
+            cr.RemitDetails = dd
+        End If
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Return dr.ScrollID
+    End Function
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J13 REMITTANCE", .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
+        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    ' Savings accounts (type 10) may take their first entry by transfer.
+    Private Shared Sub FirstEntryByTransfer()
+        Dim sb As New bAccountType
+        Assert.True(sb.GetRecord(10, "INR"))
+        If sb.FirstEntryTrfAllowed = 1 Then Return
+        sb.FirstEntryTrfAllowed = 1
+        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' An authorised customer with a passed SB account (type 10) of branch 1.
+    ' A branch entered once as a copy of branch 1 (the head office is branch 9999: the code reads branch 0 as 9999).
+    Private Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
+        Dim b As New bBranchMaster
+        If b.GetRecord(code) Then Return
+        Assert.True(b.GetRecord(1))
+        b.Code = code : b.Name = name : b.AlphaCode = alpha
+        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    Private Shared Function OpenSb(ByVal name As String) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = Br, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(Br, 10)
+        ac.AcNo = If(last = 0, Br * 1000000000L + 10000001L, last + 1)
+        ac.BranchCode = Br : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row.
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = Br, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+            .Name = name, .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = Br}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno
+        head.BranchCode = Br
+        head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+End Class
