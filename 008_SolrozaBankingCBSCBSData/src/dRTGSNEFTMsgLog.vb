@@ -10,8 +10,8 @@ Public Class dRTGSNEFTMsgLog
         Dim sQuery As String
         GetRecord = Nothing
         Try
-            ' Looks up the row by the Code column.
-            sQuery = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} WHERE Code={1}  ", TableName, pAuto)
+            ' Looks up the row by its Auto number, the key the log class writes.
+            sQuery = String.Format("SELECT " & dbHelper.GetFieldNames(TableName) & " FROM {0} WHERE Auto={1}  ", TableName, pAuto)
             GetRecord = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "GetRecord", gModuleName, True)
