@@ -123,3 +123,53 @@ CREATE TABLE DDPaid (
   PRIMARY KEY (Acno, AlphaCode, InstrumentNumber)
 )
 GO
+
+-- Electronic payments (J14): the RTGS/NEFT parameters (one active row, Status 0; a save marks the old one 9),
+-- the bank/IFSC master and the message log, as bRTGSParameter, bRTGSBankMaster and bRTGSNEFTMsgLog name them.
+CREATE TABLE RTGSParameter (
+  Auto int IDENTITY(1,1) PRIMARY KEY,
+  RTGSMinLimit float,
+  OtherCustGLAcNo numeric(18,0),
+  AllowRTGS bit,
+  AllowNEFT bit,
+  UpperTimeLimit int,
+  ClassIIIExpRemDays int,
+  AckReq bit,
+  Operator int,
+  EntryDate datetime,
+  EntryNode int,
+  Status int,
+  RTGSTime varchar(10),
+  NEFTTime varchar(10),
+  ParentBankAcNo numeric(18,0),
+  AllowRTGSOnHoliday smallint,
+  AllowRTGSOverTimeLimit smallint,
+  AllowNEFTOnHoliday smallint,
+  AllowNEFTOverTimeLimit smallint
+)
+GO
+
+CREATE TABLE RTGSBankMaster (
+  BankCode varchar(11) NOT NULL PRIMARY KEY,
+  BankName varchar(100),
+  BranchName varchar(100),
+  BankAddr varchar(255),
+  AllowRTGS smallint,
+  AllowNEFT smallint,
+  Centre varchar(50),
+  District varchar(50),
+  State varchar(50),
+  Contact1 varchar(50),
+  Contact2 varchar(50),
+  Contact3 varchar(50)
+)
+GO
+
+CREATE TABLE RTGSNEFTMsgLog (
+  Auto bigint NOT NULL PRIMARY KEY,
+  TrnDate datetime,
+  Type int,
+  sourceType int,
+  Message text
+)
+GO
