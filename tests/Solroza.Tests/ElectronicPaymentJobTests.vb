@@ -15,9 +15,12 @@ Public Class ElectronicPaymentJobTests
 
     Private Shared Sub MasterScenario()
         OpenHead(OtherBankHead, "J14 RTGS OTHER BANK CUSTOMERS")
-        Dim p As New bRTGSParameter With {.RTGSMinLimit = 200000, .OtherCustGLAcNo = CLng(OtherBankHead), .AllowRTGS = True,
-            .AllowNEFT = True, .UpperTimeLimit = 30, .ClassIIIExpRemDays = 7, .Entry_Operator = "1", .EntryNode = 3,
-            .EntryDate = #12/14/2026#, .RTGSTime = "16:30", .NEFTTime = "18:00"}
+        ' The parameter screen loads the active row (if any) before it saves the new one.
+        Dim p As New bRTGSParameter
+        p.GetRecord()
+        p.RTGSMinLimit = 200000 : p.OtherCustGLAcNo = CLng(OtherBankHead) : p.AllowRTGS = True : p.AllowNEFT = True
+        p.UpperTimeLimit = 30 : p.ClassIIIExpRemDays = 7 : p.Entry_Operator = "1" : p.EntryNode = 3
+        p.EntryDate = #12/14/2026# : p.RTGSTime = "16:30" : p.NEFTTime = "18:00"
         Assert.True(p.InsertUpdateRecord())
         Dim active As New bRTGSParameter
         Assert.True(active.GetRecord())
