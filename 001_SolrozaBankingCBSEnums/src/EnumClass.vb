@@ -6482,10 +6482,10 @@ Public Class EnumClass
         bCashcertificate
         bCurrent
         bOtherdeposit
-        bPL
+        bPL = 1
         bSBcd = 2
         bSuraksha = 7
-        bTermloan
+        bTermloan = 5
         dorroVan = 1
     End Enum
 
