@@ -1,0 +1,165 @@
+-- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
+-- stand-in (stubs/SqlServer) into PostgreSQL.
+-- Loans (J19): loan details, repayment schedule and disbursement schedule, as bLoanDetails,
+-- bLoanRepaymentsSchedule and bDisbursementSchedule (007) fill and read them and the data classes
+-- dLoanDetails, dLoanRepaymentsSchedule and dDisbursementSchedule (008) select and save them.
+-- Batches are split on lines holding just GO.
+
+-- One row per loan account (dLoanDetails.GetRecord ... WHERE Acno = n; saved through UpdateDataTable).
+CREATE TABLE LoanDetails (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL PRIMARY KEY,
+  InstalmentAmount money,
+  Principle money,
+  DuePrinciple money,
+  DueInterest money,
+  DueCharges money,
+  RecPrinciple money,
+  RecInterest money,
+  RecCharges money,
+  OverDue1 money,
+  OverDue2 money,
+  OverDue3 money,
+  Overdue4 money,
+  Overdue5 money,
+  FirstInstDate datetime,
+  NextInstDate datetime,
+  LastDisbDate datetime,
+  NumberOfInst int,
+  DueInstalment int,
+  PaidInstalment int,
+  InstFrequency smallint,
+  InstallmentType smallint,
+  DueSilentInterest money,
+  RecSilentInterest money,
+  DueSilentPenal money,
+  DueSilentCharges money,
+  DuePenal money,
+  RecPenal money,
+  LoanMaturityDate datetime,
+  LoanRepPattern varchar(50),
+  ShadowPrinciple money,
+  ShadowInterest money,
+  ShadowPenal money,
+  ShadowCharges money,
+  LoanType smallint,
+  gracePeriodReq bit,
+  GracePeriod int,
+  SlabReq bit,
+  Inst1 int, Inst2 int, Inst3 int, Inst4 int, Inst5 int,
+  InstAmt1 money, InstAmt2 money, InstAmt3 money, InstAmt4 money, InstAmt5 money,
+  LateIntDue money,
+  LateIntRec money,
+  SubsidyAmount money,
+  InitialPayment money,
+  TerminalValue money,
+  AMSAllotementNo varchar(50),
+  AMSStatus smallint,
+  OwnedBy smallint,
+  ServiceChgPer decimal(9,4),
+  ProcessingChgPattern int,
+  ProcessingCharges money,
+  ModeofProcessChg smallint,
+  processingChgAcNo numeric(18,0),
+  IntFreq smallint,
+  IntRevers tinyint,
+  LoanDepCode smallint,
+  DepAmount money,
+  isConsortium bit,
+  TotalLoanAmt money,
+  RespStatus smallint,
+  BalloonPercAmt smallint,
+  BalloonValue money,
+  NoOfBalloonPayments int,
+  UnEarnedProfitRebat money,
+  BankProfitShare money,
+  CustomerProfitShare money,
+  ProfitCollectionFreq smallint,
+  ConsortiumRefAcNo numeric(18,0)
+)
+GO
+
+-- One row per instalment (SerialNo from 1); PaymentDate/CreditAmount mark what has been repaid.
+CREATE TABLE LoanRepaymentsSchedule (
+  BranchCode int,
+  AcNo numeric(18,0) NOT NULL,
+  SerialNo int NOT NULL,
+  InstalmentDate datetime,
+  Amount money,
+  BalancePrincipal money,
+  OverdueOnDueDate money,
+  PaymentDate datetime,
+  InstalmentType smallint,
+  ActiveIndicator smallint,
+  Operator int,
+  Interest money,
+  CreditAmount money,
+  Status smallint,
+  RepaySchdNo smallint,
+  PrincipleBreakUp money,
+  IntAppAmt money,
+  PRIMARY KEY (AcNo, SerialNo)
+)
+GO
+
+-- One row per planned disbursement; ActualDate/ActualAmount once paid out.
+CREATE TABLE DisbursementSchedule (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  DisbNo smallint NOT NULL,
+  DisbDate datetime,
+  DisbAmount money,
+  ActualDate datetime,
+  ActualAmount money,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  UsedAmount money,
+  NoFurtherDisb smallint,
+  PRIMARY KEY (Acno, DisbNo)
+)
+GO
+
+-- Interest rates of an account by rate type (bIntRateMaster; the loan schedule reads the loan rate,
+-- RateType 17, in force on the working date); up to 10 amount slabs with their rates.
+CREATE TABLE IntRateMaster (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  RateType smallint NOT NULL,
+  Auto int NOT NULL,
+  CreationDate datetime,
+  StartingDate datetime,
+  EndingDate datetime,
+  Amount1 money,
+  Rate1 decimal(9,4),
+  Amount2 money,
+  Rate2 decimal(9,4),
+  Amount3 money,
+  Rate3 decimal(9,4),
+  Amount4 money,
+  Rate4 decimal(9,4),
+  Amount5 money,
+  Rate5 decimal(9,4),
+  Amount6 money,
+  Rate6 decimal(9,4),
+  Amount7 money,
+  Rate7 decimal(9,4),
+  Amount8 money,
+  Rate8 decimal(9,4),
+  Amount9 money,
+  Rate9 decimal(9,4),
+  Amount10 money,
+  Rate10 decimal(9,4),
+  ModifiedDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Starting rows: a term-loan account type (BaseType 5, loans), which no loan job enters itself.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
+  (50, 'INR', 5, 'TERM LOAN', 'TL')
+GO
