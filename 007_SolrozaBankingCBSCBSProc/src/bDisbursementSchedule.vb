@@ -730,6 +730,9 @@ NoUpdate:
                 myDailyTrn.OperatorID = pOprId
                 myDailyTrn.EntryNode = pTerminalId
                 myDailyTrn.Particulars = "Loan Disbursement to A/c : " & pTrfAcNo
+                ' The voucher is in the branch's base currency; IsValid looks up the operator's
+                ' passing level by it.
+                myDailyTrn.CurrencyCode = gBranchBaseCurrency(pBranchId)
                 myDailyTrn.Authorised = 0
                 myDailyTrn.AuthorisationNode = pTerminalId
                 myDailyTrn.AuthorisationTime = Now
