@@ -98,6 +98,8 @@ CREATE TABLE LoanRepaymentsSchedule (
   RepaySchdNo smallint,
   PrincipleBreakUp money,
   IntAppAmt money,
+  InterestRecv money,
+  PrincipleRecv money,
   PRIMARY KEY (AcNo, SerialNo)
 )
 GO

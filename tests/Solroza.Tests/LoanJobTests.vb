@@ -4,19 +4,22 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J19 loans, run as the client runs it on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026, loan type 50 of base type 5): a borrower with an SB
-' account and a term loan of 100000 sanctioned for 12 monthly instalments, the schedule the code
-' computes read back.
+' account and a term loan of 100000 sanctioned for 12 monthly instalments (the schedule the code
+' computes read back), the loan passed with its disbursement of 100000 scheduled, the first EMI marked
+' paid on the schedule and the principal due read back.
 Public Class LoanJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const LoanType As Integer = 50
 
     <Fact>
-    Public Sub ATermLoanIsSanctionedWithTwelveInstalments()
+    Public Sub ATermLoanIsSanctionedScheduledAndItsFirstInstalmentRepaid()
         Client.Run(AddressOf LoanScenario)
     End Sub
 
     Private Shared Sub LoanScenario()
+        CreatePostingProcedures()
+        SetPassingLimit(9, 1000000D)
         Dim sb As Double = OpenAccount("RAVI KUMAR", 10, 0)
         Dim loan As Double = OpenAccount("RAVI KUMAR", LoanType, 100000D)
 
@@ -52,6 +55,72 @@ Public Class LoanJobTests
             principal += CDec(r("PrincipleBreakUp"))
         Next
         Assert.Equal(100000D, principal)
+
+        ' The loan account is passed and its one disbursement of 100000 scheduled.
+        PassAccount(loan)
+        Dim disb As New bDisbursementSchedule With {.Acno = loan, .BranchCode = 1, .DisbNo = 1, .DisbDate = WorkingDate,
+            .DisbAmount = 100000D, .Operator_Renamed = 1, .Authorised = 1}
+        Assert.True(disb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(100000D, CDec(disb.GetList(loan).Rows(0)("DisbAmount")))
+
+        ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
+        Dim first As DataRow = sch.Rows(0)
+        Dim emi As Decimal = CDec(first("Amount"))
+        Assert.True(back.MarkPaidDateInRepaySchd(loan, emi, emi, WorkingDate.AddMonths(1)))
+        Dim paid As New bLoanRepaymentsSchedule
+        Assert.True(paid.GetRecord(loan, 1S))
+        Assert.Equal(emi, paid.CreditAmount)
+        Assert.Equal(WorkingDate.AddMonths(1), CDate(paid.PaymentDate))
+        Assert.True(paid.GetRecord(loan, 2S))
+        Assert.Equal(0D, paid.CreditAmount)
+        Assert.Equal(CDec(first("PrincipleBreakUp")), back.GetDuePrincipleFromSch(loan, WorkingDate.AddMonths(1)))
+    End Sub
+
+    ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used.
+    Private Shared Sub PassAccount(ByVal acno As Double)
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("j19loan") Then
+            user = New bUsers With {.AlphaCode = "j19loan", .Name = "J19 OFFICER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 9, .ChangeFrequency = 30, .CreatedBy = 1}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), user.ErrorStr)
+            user.AuthorisedBy = 1
+            Assert.True(user.Pass(1))
+            Assert.True(user.GetRecordbyAlphacode("j19loan"))
+        End If
+        Dim pass As New bAccounts With {.Supervisor = user.code, .AuthoNode = 3}
+        Assert.True(pass.Pass(acno), pass.ErrorStr)
+    End Sub
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
+    Private Shared Sub CreatePostingProcedures()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, 1S, "INR")
+        pl.Code = level : pl.BranchGrade = 1S : pl.CurrencyCode = "INR"
+        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
+        pl.IBEntryAllowed = True ' branch 1's account numbers read as another branch's (gBranchCode)
+        Assert.True(pl.InsertUpdateRecord())
     End Sub
 
     ' An authorised customer (created once per run) with an account of the type, passed; a loan
@@ -69,9 +138,11 @@ Public Class LoanJobTests
         ac.BranchCode = 1 : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        ac.AllowAccessFromOtherBranch = 1 ' numbers of branch 1 are shorter than the 12 digits gBranchCode reads a branch from
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        If acType <> LoanType Then PassAccount(ac.AcNo)
         Return ac.AcNo
     End Function
 
