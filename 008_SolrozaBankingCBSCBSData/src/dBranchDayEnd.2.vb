@@ -39,7 +39,7 @@ Partial Public Class dBranchDayEnd
             oData = New dAuthorisation
             ' Only the row count of the returned table is used. A Nothing result is treated as
             ' zero pending transfer vouchers.
-            UnAuthoData = oData.GetList(BranchID, AuthoIDEnum.transfervoucher, Nothing, Nothing, Nothing, "", 0, 0, False, 0, 0)
+            UnAuthoData = oData.GetList(BranchID, AuthoIDEnum.DailyTransactions, Nothing, Nothing, Nothing, "", 0, 0, False, 0, 0)
             If Not UnAuthoData Is Nothing AndAlso UnAuthoData.Rows.Count > 0 Then
                 TotUnAutho = UnAuthoData.Rows.Count
             Else
