@@ -61,17 +61,17 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Cashier vouchers^" & TranType.TransferFromCashier & "|"
 
             '''' Get List of account Unautho Vouchers
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountOpening)
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AT_PROCESSOVER_ACCOUNTS)
             ' The same helper serves both account kinds, and the AuthoIDEnum argument picks which
             ' pending kind is counted.
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Account(s) Opened^" & AuthoIDEnum.AccountOpening & "|"
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountCorrectionAutho)
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AT_CLOSE_ACCOUNTS)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Account(s) Corrected^" & AuthoIDEnum.AccountCorrectionAutho & "|"
 
             '''' Get List of Customer Unautho Vouchers
-            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.customeropen)
+            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.AT_UN_FREEZE_CUSTOMER)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Customer(s) Opened^" & AuthoIDEnum.customeropen & "|"
-            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.CustomerCorrectionAutho)
+            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.AT_Freeze_Customer)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Customer Correction^" & AuthoIDEnum.CustomerCorrectionAutho & "|"
 
             '''' Get List of Unautho ChequeBook Issue and Delete
