@@ -87,9 +87,9 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Stoppayment Reversal(s)^" & AuthoIDEnum.StopPayRevokeIssue & "|"
 
             '''' Get List of Unautho Limit Instructions
-            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.NewLimitSanctioned)
+            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitAccount)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Limit(s)^" & AuthoIDEnum.NewLimitSanctioned & "|"
-            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitCorrectionAutho)
+            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitAccountDeletion)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Limit(s) Corrected^" & AuthoIDEnum.LimitCorrectionAutho & "|"
 
             '''' Get List of Unautho Lien Noting and Lien Corr
