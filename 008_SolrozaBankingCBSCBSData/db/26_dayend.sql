@@ -1,0 +1,250 @@
+-- Day begin, branch day end and system lock (J26): what the day-end checks and the day begin read
+-- and write. Plain SQL Server DDL; columns and types as the data classes (dBranchDayEnd*.vb,
+-- dDayBegin.vb and the d-classes they call) name them. Batches are split on lines holding just GO.
+
+-- The vouchers waiting for authorisation, one row a voucher, as the authorisation lists
+-- (dAuthorisation.GetList) and the day-end counts (dBranchDayEnd) read them; no code creates it.
+CREATE VIEW AuthoTrnList AS
+  SELECT d.Auto AS RecNo, d.Acno, a.Name, t.Name AS TrnType, d.ChequeNumber, d.Amount, d.CrDr,
+  u.AlphaCode AS Opr, d.EntryNode, d.EntryTime, d.Type, d.VoucherType, d.VoucherTakenFrom,
+  a.CurrencyCode AS AcCurrency, d.Operator, d.CurrencyCode, d.CurrencyRate, d.CurrencyAmount,
+  d.TDBatchNumber, d.ScrollID, d.BranchCode, d.DepositNumber, d.TransactionCode, d.Particulars
+  FROM DailyTransactions d INNER JOIN Accounts a ON a.Acno = d.Acno
+  LEFT OUTER JOIN TransactionType t ON t.Code = d.Type
+  LEFT OUTER JOIN Users u ON u.Code = d.Operator
+  WHERE d.Authorised = 0 AND ISNULL(d.Status, 0) = 0
+GO
+
+-- What the day-end list of unauthorised entries (dBranchDayEnd.GetUnAuthorisedListForDayEnd) counts
+-- in other areas' tables: each made here, with the columns the counts name, only where no area file
+-- loaded before this one made it.
+IF OBJECT_ID('TrnSPL') IS NULL
+CREATE TABLE TrnSPL (
+  TrnNo int,
+  TrnDate datetime,
+  BranchCode int,
+  MOFDiffAmt money
+)
+GO
+IF OBJECT_ID('TrnLocker') IS NULL
+CREATE TABLE TrnLocker (
+  Auto int,
+  TrnDate datetime,
+  BranchCode int,
+  PenalAmount money
+)
+GO
+IF OBJECT_ID('TrfBatchInComplete') IS NULL
+CREATE TABLE TrfBatchInComplete (
+  TrfBatchId int NOT NULL,
+  PRIMARY KEY (TrfBatchId)
+)
+GO
+IF OBJECT_ID('StandingInstruction') IS NULL
+CREATE TABLE StandingInstruction (
+  BranchCode int,
+  Authorised tinyint,
+  Indicator smallint
+)
+GO
+IF OBJECT_ID('CustomerInwardChqTrn') IS NULL
+CREATE TABLE CustomerInwardChqTrn (
+  BranchCode int,
+  Authorised tinyint,
+  Status tinyint,
+  EntryFrom varchar(10)
+)
+GO
+IF OBJECT_ID('OCC') IS NULL
+CREATE TABLE OCC (
+  BranchCode int,
+  Status tinyint,
+  EntryAuthorised tinyint,
+  IsPurchased tinyint,
+  PurchaseAuthorised tinyint
+)
+GO
+IF OBJECT_ID('OBC') IS NULL
+CREATE TABLE OBC (
+  BranchCode int,
+  Status tinyint,
+  EntryAuthorised tinyint,
+  IsPurchased tinyint,
+  PurchaseAuthorised tinyint,
+  IsDiscounted tinyint,
+  DiscountAuthorised tinyint
+)
+GO
+IF OBJECT_ID('ICC') IS NULL
+CREATE TABLE ICC (
+  BranchCode int,
+  ICCIndicator tinyint,
+  IsBookingAuthorised tinyint,
+  IsChqCanceled tinyint,
+  IsChqCanceledAuthorised tinyint
+)
+GO
+IF OBJECT_ID('IBC') IS NULL
+CREATE TABLE IBC (
+  BranchCode int,
+  Status tinyint,
+  IsBookingAuthorised tinyint,
+  BookingAuthorised tinyint,
+  IsChqReceived tinyint,
+  IsChqReceivedAuthorised tinyint,
+  IsChqCanceled tinyint
+)
+GO
+IF OBJECT_ID('OCCOBCReceive') IS NULL
+CREATE TABLE OCCOBCReceive (
+  BranchCode int,
+  BatchNo int,
+  Status tinyint,
+  ReceiveAuthorised tinyint
+)
+GO
+IF OBJECT_ID('ICCReceive') IS NULL
+CREATE TABLE ICCReceive (
+  BranchCode int,
+  BatchNo int,
+  ReceiveAuthorised tinyint
+)
+GO
+IF OBJECT_ID('RemitTransaction') IS NULL
+CREATE TABLE RemitTransaction (
+  BranchCode int,
+  DDBC varchar(2),
+  TrnType smallint,
+  Indicator smallint,
+  IsCancelAuthorised tinyint
+)
+GO
+IF OBJECT_ID('ECSRBIFileDtl') IS NULL
+CREATE TABLE ECSRBIFileDtl (
+  Auto int,
+  BranchCode int,
+  ECSTransCode smallint,
+  ECSTransDate datetime,
+  EcsTransAmount money,
+  ItemSeqNo varchar(20),
+  DestAcno numeric(18,0),
+  Operator int,
+  Status tinyint,
+  Authorised tinyint
+)
+GO
+IF OBJECT_ID('BankCreditLine') IS NULL
+CREATE TABLE BankCreditLine (
+  Auto int NOT NULL,
+  CurrencyCode varchar(10),
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('CustomerCreditLine') IS NULL
+CREATE TABLE CustomerCreditLine (
+  CrLineNo int NOT NULL,
+  CustNo int,
+  BankCrLineNo int,
+  BranchCode int,
+  Amount money,
+  NonFundAmount money,
+  UsedAmount money,
+  UsedNonFundAmt money,
+  StartDate datetime,
+  EndDate datetime,
+  GuaranteeMode tinyint,
+  Operator int,
+  Status tinyint,
+  Authorised tinyint,
+  PRIMARY KEY (CrLineNo)
+)
+GO
+IF OBJECT_ID('TrnFixedDeposit') IS NULL
+CREATE TABLE TrnFixedDeposit (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  DepositNumber smallint,
+  OptionType smallint,
+  NewPeriodDays int,
+  NewPeriodMonths int,
+  RenewalAmount money,
+  TrnAmount money,
+  ExtMaturityAmount money,
+  ExtMaturityDate datetime,
+  RatePattern int,
+  InterestRate decimal(9,4),
+  Scheme smallint,
+  MaturityAcNo numeric(18,0),
+  TDSAcNo numeric(18,0),
+  CrIntAcNo numeric(18,0),
+  Operator int,
+  ExtensionOperator int,
+  ExtensionAuthorised tinyint,
+  Authorised tinyint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Account closing (J25): one row a closing, numbered by dAcClosing.InsertUpdateRecord (GetNextAutoNo)
+-- and saved through UpdateDataTable; bAcClosing.FillRs/FillProperties name the columns.
+CREATE TABLE AcClosing (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  ClosingBranch int,
+  ClosingDate datetime,
+  ClosingAmount money,
+  ClosingCrDr tinyint,
+  ClosingChequeNo int,
+  ClosingChequeDate datetime,
+  ClosingChequeAlpha varchar(6),
+  ClosingTrsfAcNo numeric(18,0),
+  ClosingOperator int,
+  ClosingSupervisor int,
+  IsClosingAuthorised tinyint,
+  OptionType smallint,
+  OldStatus smallint,
+  Status smallint,
+  DailyTrnNo int,
+  TokenNo varchar(40),
+  ClosingPeriodChg money,
+  ClosingCharges money,
+  IsBCPO tinyint,
+  CloseChgPatt varchar(20),
+  CloseChgSubPatt varchar(20),
+  BCAuto int,
+  BCAcno numeric(18,0),
+  BCSubTrCode varchar(20),
+  BCFavouring varchar(100),
+  BCRemarks varchar(255),
+  BCProtectionNumber int,
+  BCCrossMarking smallint,
+  BCRemmiterName varchar(100),
+  BCAuthoriseSign1 int,
+  BCAuthoriseSign2 int,
+  BCRePrintReason smallint,
+  ServiceTaxVoucherInfo varchar(2000),
+  MinBalChg money,
+  AvgBalChg money,
+  CashierAuto int,
+  PendingCharges money,
+  TrnType smallint,
+  Particulars varchar(2000),
+  closereason int,
+  GroupId int,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- One row a branch day end (dBranchMaster.GenDataForBranchDayend; branch 9999 the bank's own), as the
+-- day-end marking report reads it.
+CREATE TABLE BranchDayEnd (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  EntryTime datetime,
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO

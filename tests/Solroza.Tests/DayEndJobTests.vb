@@ -1,0 +1,195 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J26 branch day end, bank day end and day begin, run as the client runs them on the SQL Server
+' stand-in with the database folder's starting data (bank and branch 1 working on 14-Dec-2026).
+' The day end runs on a branch of its own (26) with two transfer batches, one left unpassed; the
+' day begin moves the whole bank past a holiday on 15-Dec, so the scenario puts the bank and the
+' branches back on 14-Dec, open, when it ends.
+Public Class DayEndJobTests
+
+    Private Const Branch As Integer = 26
+    Private Const DrHead As Double = 9999026002601
+    Private Const CrHead As Double = 9999026002602
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Shared ReadOnly Holiday As Date = #12/15/2026#
+
+    <Fact>
+    Public Sub TheBranchClosesOnceAllIsPassedAndTheDayBeginsPastTheHoliday()
+        Client.Run(AddressOf DayEndScenario)
+    End Sub
+
+    Private Shared Sub DayEndScenario()
+        CreatePostingProcedures()
+        OpenBranch()
+        OpenHead(DrHead, "J26 TRANSFER DEBITS")
+        OpenHead(CrHead, "J26 TRANSFER CREDITS")
+        SetPassingLimit(9, 100000D)
+        Dim pending As Integer = 0
+        Try
+            Dim passed As Integer = EnterBatch(120D)
+            pending = EnterBatch(80D)
+            PassBatch(EnumClass.TransactionPassRejectEnum.Pass, passed)
+
+            ' The unpassed batch holds the day end back: the list names the transfer vouchers.
+            Dim dayEnd As New bBranchDayEnd
+            Dim canGoAhead As Boolean = True
+            Dim list As String = dayEnd.GetUnAuthorisedList(Branch, canGoAhead, WorkingDate)
+            Assert.False(canGoAhead)
+            Assert.Equal("1 Transfer vouchers ^" & CInt(EnumClass.TranType.TransferTrn) & "|", list)
+
+            PassBatch(EnumClass.TransactionPassRejectEnum.Pass, pending)
+            pending = 0
+            Assert.Equal("", dayEnd.GetUnAuthorisedList(Branch, canGoAhead, WorkingDate))
+            Assert.True(canGoAhead)
+            Assert.True(dayEnd.DoBranchDayEnd(Branch, 1), dayEnd.ErrorStr)
+            Dim closed As New bBranchMaster
+            Assert.True(closed.GetRecord(Branch))
+            Assert.Equal(1S, closed.SystemLock)
+            Assert.True(closed.IsDayEndOver(Branch))
+            ' A second day end on a closed branch is refused.
+            Assert.False(dayEnd.DoBranchDayEnd(Branch, 1))
+            Assert.Equal(dayEnd.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0102") & "|", dayEnd.ErrorStr)
+
+            ' Bank day end, then day begin on the next working day past the bank's holiday.
+            Dim cal As New bCalender With {.HolidayCode = 1, .HolidayDate = Holiday}
+            If cal.IsValid(Branch & "|9999|", Holiday, 1) Then Assert.True(cal.MarkHolidays(Branch & "|9999"))
+            SetBankLock(1)
+            Dim newDate, oldDate As Date
+            Dim begin As New bDayBegin With {.UserId = 1, .NodeID = 3}
+            Assert.True(begin.DayBegin(newDate, oldDate), begin.ErrorMessage)
+            Assert.Equal(WorkingDate, oldDate)
+            Assert.Equal(#12/16/2026#, newDate)
+            Dim bank As New bBankParameters
+            Assert.True(bank.GetRecord())
+            Assert.Equal(newDate, bank.WorkingDate)
+            Dim opened As New bBranchMaster
+            Assert.True(opened.GetRecord(Branch))
+            Assert.Equal(newDate, opened.WorkingDate)
+            Assert.Equal(0S, opened.SystemLock)
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+
+            ' A voucher on the old date is now refused.
+            Dim late As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+            Assert.False(late.IsValid())
+            Assert.Equal(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
+        Finally
+            If pending <> 0 Then PassBatch(EnumClass.TransactionPassRejectEnum.Reject, pending)
+            Restore()
+        End Try
+    End Sub
+
+    ' The bank and every branch back on 14-Dec-2026, open; the holiday and the day begin's balance
+    ' snapshots of the new date gone, so the scenario runs again on the same database.
+    Private Shared Sub Restore()
+        Call New bCalender().DeleteHoliday(Branch & ",9999", Holiday)
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        Dim newDate As Date = bank.WorkingDate
+        bank.WorkingDate = WorkingDate
+        bank.SystemLock = 0
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        For Each code As Integer In {1, Branch}
+            Dim br As New bBranchMaster
+            Assert.True(br.GetRecord(code))
+            br.WorkingDate = WorkingDate
+            br.SystemLock = 0
+            Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        If newDate <> WorkingDate Then
+            Dim db As New dDayBegin
+            For Each name As String In {"glpl", "accounts", "master", "deposit"}
+                db.DropTableExist(name & newDate.ToString("yyyyMMdd"), True)
+            Next
+        End If
+    End Sub
+
+    ' Branch 26, a copy of branch 1 under its own code and grade 1 (the passing levels' grade).
+    Private Shared Sub OpenBranch()
+        Dim br As New bBranchMaster
+        If br.GetRecord(Branch) Then Return
+        Assert.True(br.GetRecord(1))
+        br.Code = Branch
+        br.Name = "DAY END BRANCH"
+        br.AlphaCode = "DAYEND"
+        br.BranchGrade = "1"
+        Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
+    Private Shared Sub CreatePostingProcedures()
+        SetBankLock(1)
+        Try
+            Dim msg As String = ""
+            Dim db As New dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+            Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
+            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
+            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+    End Sub
+
+    Private Shared Sub SetBankLock(ByVal value As Short)
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = value
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' A GL head of type 1 on branch 26 with its statistical codes and branch copies.
+    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = Branch, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+            .Name = name, .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = Branch}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno
+        head.BranchCode = Branch
+        head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, 1S, "INR")
+        pl.Code = level
+        pl.BranchGrade = 1S
+        pl.CurrencyCode = "INR"
+        pl.CreditCash = limit
+        pl.CreditTransfer = limit
+        pl.DebitCash = limit
+        pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
+    Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
+        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Return dr.ScrollID
+    End Function
+
+    Private Shared Sub PassBatch(ByVal how As EnumClass.TransactionPassRejectEnum, ByVal scroll As Integer)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(how, scroll, Branch), autho.ErrorStr)
+    End Sub
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Branch,
+            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3,
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J26 TRANSFER", .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+End Class
