@@ -72,9 +72,9 @@ Nextstep:
                 ' Added here for checking table drop
                 If DBType = DataBaseTypeEnum.SQLSERVER And Not TableName.StartsWith("#") Then
                     Dim strPath As String = System.Configuration.ConfigurationManager.AppSettings("ErrorLogPath").ToString
-                    ' Slashes are trimmed from both ends, so exactly one separator comes before
+                    ' Slashes are trimmed from the end, so exactly one separator comes before
                     ' the file name.
-                    Dim strFile As String = strPath.Trim(New Char() {"/", "\"})
+                    Dim strFile As String = strPath.TrimEnd(New Char() {"/", "\"})
                     ' en-US is fixed here so that the file name and time stamp use the same digits
                     ' and calendar whatever the machine culture.
                     strFile = strFile & "\hashtmp" & DateTime.Now.ToString("yyyyMMdd", New CultureInfo("en-US")) & ".txt"
