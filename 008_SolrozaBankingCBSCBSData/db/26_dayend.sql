@@ -248,3 +248,65 @@ CREATE TABLE BranchDayEnd (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Accounts marked inoperative or dormant at day begin and back to operative
+-- (dDayBegin.UpdateAcnoStatusToInOprFrmOpr / UpdateAcnoStatusToOprFrmInOpr).
+CREATE TABLE InOperativeAcHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  BranchCode int,
+  InOperativeSince datetime,
+  InOperativeMarkedOn datetime,
+  InOperativeMarkedBy int,
+  InOperativeUpto datetime,
+  OperativeMarkdOn datetime,
+  OperativeMarkedBy int,
+  IsDormant tinyint,
+  FromDayBegin tinyint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The day-end steps; dDayBegin.InitialiseRunningNumbers clears their Indicator each day.
+CREATE TABLE DayEndProcessMst (
+  Code int NOT NULL,
+  Name varchar(100),
+  Indicator tinyint,
+  PRIMARY KEY (Code)
+)
+GO
+-- Yesterday's vouchers, copied from DailyTransactions column for column at day begin.
+SELECT * INTO PreviousDayTransactions FROM DailyTransactions WHERE 1 = 0
+GO
+-- Tables the day begin empties (RunningNumbers.TableName lists more, InitialiseRunningNumbersFromTables).
+ALTER TABLE RunningNumbers ADD TableName varchar(50)
+GO
+-- The current balance due, in the day begin's balance snapshot.
+ALTER TABLE AccountMaster ADD CurrentBD money
+GO
+-- What the day begin clears in other areas' tables, made here only where no area file did.
+IF OBJECT_ID('ClearingTransactions') IS NULL
+CREATE TABLE ClearingTransactions (
+  Auto int,
+  BranchCode int,
+  Status tinyint
+)
+GO
+IF OBJECT_ID('DepositTransactions') IS NULL
+CREATE TABLE DepositTransactions (
+  AcNo numeric(18,0),
+  DepositNumber smallint
+)
+GO
+IF OBJECT_ID('DepositTrn') IS NULL
+CREATE TABLE DepositTrn (
+  AcNo numeric(18,0),
+  DepositNumber smallint
+)
+GO
+IF OBJECT_ID('TokenMaster') IS NULL
+CREATE TABLE TokenMaster (
+  BranchCode int,
+  TokenNo int,
+  Status tinyint
+)
+GO

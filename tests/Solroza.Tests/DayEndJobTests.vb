@@ -56,6 +56,8 @@ Public Class DayEndJobTests
             Dim cal As New bCalender With {.HolidayCode = 1, .HolidayDate = Holiday}
             If cal.IsValid(Branch & "|9999|", Holiday, 1) Then Assert.True(cal.MarkHolidays(Branch & "|9999"))
             SetBankLock(1)
+            ' The month's voucher table, which the bank's first day begin of a month makes.
+            Call New dDayBegin().CreateMonthTrnTable(12S, 2026S)
             Dim newDate, oldDate As Date
             Dim begin As New bDayBegin With {.UserId = 1, .NodeID = 3}
             Assert.True(begin.DayBegin(newDate, oldDate), begin.ErrorMessage)
