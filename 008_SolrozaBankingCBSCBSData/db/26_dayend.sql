@@ -310,3 +310,9 @@ CREATE TABLE TokenMaster (
   Status tinyint
 )
 GO
+
+-- Starting data: the bank's first month voucher table, TrnDec2026 (dDayBegin.CreateMonthTrnTable makes
+-- it and builds the MonthlyTransactions view from it onward; with no first month it walks every month
+-- from the year 1).
+UPDATE BankParameters SET FirstMthTrnTableName = 'TrnDec2026', FirstMthTrnLastTrnDate = '20261231'
+GO
