@@ -311,8 +311,11 @@ CREATE TABLE TokenMaster (
 )
 GO
 
--- Starting data: the bank's first month voucher table, TrnDec2026 (dDayBegin.CreateMonthTrnTable makes
--- it and builds the MonthlyTransactions view from it onward; with no first month it walks every month
--- from the year 1).
+-- Starting data: the bank's first month voucher table, TrnDec2026, column for column as DailyTransactions
+-- (the day begin copies the day's vouchers into it by position); dDayBegin.CreateMonthTrnTable makes the
+-- next months' and builds the MonthlyTransactions view from this first one onward (with no first month
+-- named it walks every month from the year 1).
+SELECT * INTO TrnDec2026 FROM DailyTransactions WHERE 1 = 0
+GO
 UPDATE BankParameters SET FirstMthTrnTableName = 'TrnDec2026', FirstMthTrnLastTrnDate = '20261231'
 GO

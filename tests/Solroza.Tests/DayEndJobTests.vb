@@ -47,7 +47,7 @@ Public Class DayEndJobTests
         End Try
     End Sub
 
-    <Fact(Skip:="The day begin moves the day's vouchers to the month table by SqlBulkCopy (sp_tablecollations_100, then a TDS bulk load), which the SQL Server stand-in does not carry yet")>
+    <Fact(Skip:="The day begin copies the day's vouchers to the month table by SqlBulkCopy (sp_tablecollations_100, then a TDS bulk load), which the SQL Server stand-in does not carry yet")>
     Public Sub TheDayBeginsOnTheNextWorkingDayAndTheOldDateIsClosed()
         Client.Run(AddressOf DayBeginScenario)
     End Sub
@@ -65,8 +65,6 @@ Public Class DayEndJobTests
             Dim cal As New bCalender With {.HolidayCode = 1, .HolidayDate = Holiday}
             If cal.IsValid(Branch & "|9999|", Holiday, 1) Then Assert.True(cal.MarkHolidays(Branch & "|9999"))
             SetBankLock(1)
-            ' The month's voucher table, as the bank's first day begin of a month makes it.
-            Call New dDayBegin().CreateMonthTrnTable(12S, 2026S)
             Dim newDate, oldDate As Date
             Dim begin As New bDayBegin With {.UserId = 1, .NodeID = 3}
             Assert.True(begin.DayBegin(newDate, oldDate), begin.ErrorMessage)
