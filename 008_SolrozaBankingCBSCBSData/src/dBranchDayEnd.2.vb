@@ -39,7 +39,7 @@ Partial Public Class dBranchDayEnd
             oData = New dAuthorisation
             ' Only the row count of the returned table is used. A Nothing result is treated as
             ' zero pending transfer vouchers.
-            UnAuthoData = oData.GetList(BranchID, AuthoIDEnum.transfervoucher, Nothing, Nothing, Nothing, "", 0, 0, False, 0, 0)
+            UnAuthoData = oData.GetList(BranchID, AuthoIDEnum.DailyTransactions, Nothing, Nothing, Nothing, "", 0, 0, False, 0, 0)
             If Not UnAuthoData Is Nothing AndAlso UnAuthoData.Rows.Count > 0 Then
                 TotUnAutho = UnAuthoData.Rows.Count
             Else
@@ -61,17 +61,17 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Cashier vouchers^" & TranType.TransferFromCashier & "|"
 
             '''' Get List of account Unautho Vouchers
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountOpening)
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AT_PROCESSOVER_ACCOUNTS)
             ' The same helper serves both account kinds, and the AuthoIDEnum argument picks which
             ' pending kind is counted.
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Account(s) Opened^" & AuthoIDEnum.AccountOpening & "|"
-            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AccountCorrectionAutho)
+            TotUnAutho = AccountsUnAuthoVouchers(BranchID, AuthoIDEnum.AT_CLOSE_ACCOUNTS)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Account(s) Corrected^" & AuthoIDEnum.AccountCorrectionAutho & "|"
 
             '''' Get List of Customer Unautho Vouchers
-            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.customeropen)
+            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.AT_UN_FREEZE_CUSTOMER)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Customer(s) Opened^" & AuthoIDEnum.customeropen & "|"
-            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.CustomerCorrectionAutho)
+            TotUnAutho = CustomersUnAuthoVouchers(BranchID, AuthoIDEnum.AT_Freeze_Customer)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Customer Correction^" & AuthoIDEnum.CustomerCorrectionAutho & "|"
 
             '''' Get List of Unautho ChequeBook Issue and Delete
@@ -87,9 +87,9 @@ Partial Public Class dBranchDayEnd
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Stoppayment Reversal(s)^" & AuthoIDEnum.StopPayRevokeIssue & "|"
 
             '''' Get List of Unautho Limit Instructions
-            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.NewLimitSanctioned)
+            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitAccount)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " New Limit(s)^" & AuthoIDEnum.NewLimitSanctioned & "|"
-            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitCorrectionAutho)
+            TotUnAutho = LimitAddCorrUnAuthoVouchers(BranchID, AuthoIDEnum.LimitAccountDeletion)
             If TotUnAutho <> 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Limit(s) Corrected^" & AuthoIDEnum.LimitCorrectionAutho & "|"
 
             '''' Get List of Unautho Lien Noting and Lien Corr
