@@ -1273,14 +1273,14 @@ Public Class bCities
     End Sub
 
     ''' <summary>
-    ''' This takes the next BatchID running number, used to group one save's history entries.
+    ''' This takes the next change-history batch number (CORRECTIONBATCH), used to group one save's history entries.
     ''' </summary>
     Private Function GetCorrectionBatchID() As Integer
         Dim objRunningNumbers As New bRunningNumbers
         Try
             ' CInt throws OverflowException if the running number exceeds Int32.MaxValue
             ' (2,147,483,647).
-            GetCorrectionBatchID = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.BatchID))
+            GetCorrectionBatchID = CInt(objRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCorrectionBatchId", g_modName)
         End Try

@@ -382,7 +382,7 @@ Public Class bClearingBanks
         Try
             pWorkingDate = FetchWorkingDate(9999)
             ' The batch number is drawn on every edit, even when no field turns out to differ.
-            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.BatchID)
+            iBatchID = (New bRunningNumbers).NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
             m_Context = rsMain
             dp = New bChangeHistory
             With m_Context
