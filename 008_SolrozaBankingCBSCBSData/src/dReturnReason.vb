@@ -129,7 +129,7 @@ Public Class dReturnReason
 
     ''' <summary>
     ''' Returns max(Code)+1 over rows whose LangID matches the current UI culture, ignoring case.
-    ''' For example, codes 1 to 12 give 13. It returns 0 when that language has no rows.
+    ''' For example, codes 1 to 12 give 13. It returns 1 when that language has no rows.
     ''' </summary>
     Public Function GetAutoNo() As Integer
         Try
@@ -141,7 +141,7 @@ Public Class dReturnReason
             strLangID = ObjCulture.TextInfo.CultureName
             strQuery = "Select max(Code)+1 as code from  ReturnReason where UPPER(langid) = '" & strLangID.ToUpper & "'"
             dt = OpenDataTable(strQuery, TableName, True)
-            GetAutoNo = CInt(IIf(IsDBNull(dt.Rows(0).Item("Code")), 0, dt.Rows(0).Item("Code")))
+            GetAutoNo = CInt(IIf(IsDBNull(dt.Rows(0).Item("Code")), 1, dt.Rows(0).Item("Code")))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
