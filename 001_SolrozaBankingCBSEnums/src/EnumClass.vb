@@ -4385,7 +4385,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum SchemeBaseTypeEnum
-        GlAdvancePL
+        GlAdvancePL = 1
         AbstractAnnuity
         PurwaAnnuity
         SpecialDeposit
@@ -5251,7 +5251,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum UserAuthoEnum
-        Authorised
+        Authorised = 1
     End Enum
 
     Public Enum UserIndicator
@@ -6483,10 +6483,10 @@ Public Class EnumClass
         bCurrent
         bOtherdeposit
         bPL
-        bSBcd
-        bSuraksha
+        bSBcd = 2
+        bSuraksha = 7
         bTermloan
-        dorroVan
+        dorroVan = 1
     End Enum
 
     Public Enum enumUserTypes
