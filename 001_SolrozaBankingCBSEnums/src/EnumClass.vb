@@ -258,8 +258,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum ACTypeStatus
-        Deleted
-        Closed
+        Deleted = 8
+        Closed = 9
     End Enum
 
     Public Enum AlertType
