@@ -199,7 +199,7 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 mrsRow = rsMain.NewRow
                 rsMain.Rows.Add(mrsRow)
                 'Numbers by Data Layer
-                mvarScrollID = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.ClgScrollId)
+                mvarScrollID = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.CRClgScroll)
                 mvarTDBatchNumber = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBatchNumber)
                 ' Every inserted entry is a debit. Instruments_Credit entries keep the status
                 ' the caller set, and all others start Active.
