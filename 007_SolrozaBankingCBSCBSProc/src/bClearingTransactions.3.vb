@@ -201,9 +201,10 @@ Partial Public Class bClearingTransactions : Inherits BusinessCommon
                 'Numbers by Data Layer
                 mvarScrollID = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.CRClgScroll)
                 mvarTDBatchNumber = rsRun.NextNumber(Enums.EnumClass.RunningNumbersEnum.TDBatchNumber)
-                ' Every inserted entry is a debit. Instruments_Credit entries keep the status
+                ' Every inserted entry is a clearing credit to the party: PostClearing posts it with
+                ' this CrDr and a return debits it back. Instruments_Credit entries keep the status
                 ' the caller set, and all others start Active.
-                CrDr = TransactionNatureEnum.Debit
+                CrDr = TransactionNatureEnum.ClearingCredit
                 If Not TrnType = ClearingTypesEnum.Instruments_Credit Then
                     Status = TransactionStatusEnum.Active
                 End If
