@@ -284,18 +284,18 @@ Partial Public Class bClearingTransactions
 
                If VB.IsNothing(iClgType) Then
                    If VB.IsNothing(vrlgRecNo) Then
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate)
                    Else
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, lgAutoNo:=vrlgRecNo) 'Do Not Remove This Flag
                    End If
                ElseIf Not VB.IsNothing(iClgType) Then
                    If VB.IsNothing(vrlgRecNo) Then
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, iClgType:=iClgType)
                    Else
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, iClgType, vrlgRecNo)
                    End If
                End If

@@ -59,15 +59,15 @@ Partial Public Class bClearingTransactions
             ' combinations calls the list differently.
             If IsNothing(iClgType) Then
                 If IsNothing(vrlgRecNo) Then
-                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.eCreditTrueClearingAfterRelease, BranchID, vrClgDate)
+                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.UnPosting_Cr, BranchID, vrClgDate)
                 Else
-                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.eCreditTrueClearingAfterRelease, BranchID, vrClgDate, , vrlgRecNo)
+                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.UnPosting_Cr, BranchID, vrClgDate, , vrlgRecNo)
                 End If
             ElseIf Not IsNothing(iClgType) Then
                 If IsNothing(vrlgRecNo) Then
-                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.eCreditTrueClearingAfterRelease, BranchID, vrClgDate, iClgType)
+                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.UnPosting_Cr, BranchID, vrClgDate, iClgType)
                 Else
-                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.eCreditTrueClearingAfterRelease, BranchID, vrClgDate, iClgType, vrlgRecNo)
+                    rsClgtrn = GetListForPosting_Cr(ClearingPostCreditEnum.UnPosting_Cr, BranchID, vrClgDate, iClgType, vrlgRecNo)
                 End If
             End If
 
