@@ -248,3 +248,22 @@ CREATE TABLE InwardReturn (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+-- Cheques booked on a deposit slip before they are lodged (dClearingTransactions slip booking); the
+-- posting of a lodged cheque writes its voucher's number back here.
+CREATE TABLE ClearingSlipBooking (
+  Auto int NOT NULL,
+  BatchAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  AcNo numeric(18,0),
+  Amount money,
+  TotalCheques int,
+  SlipAmount money,
+  ClgAuto int,
+  DailyAuto int,
+  DailyTrnDate datetime,
+  IsPosted smallint,
+  OtherBranchCode int,
+  PRIMARY KEY (Auto)
+)
+GO
