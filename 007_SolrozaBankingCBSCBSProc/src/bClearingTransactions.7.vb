@@ -246,7 +246,7 @@ Partial Public Class bClearingTransactions
             objRet = New bOutwardReturn
 
             ' One transfer batch number is drawn per call and shared by every entry in the list.
-            dblTrfBatchNo = objRunNum.NextNumber(RunningNumbersEnum.InterBranchTransferBatchNo)
+            dblTrfBatchNo = objRunNum.NextNumber(RunningNumbersEnum.TrfBatchNo)
             If Not IsNothing(lgCrBranchId) Then _
                    vrAddId = FetchWorkingDate(Val(lgCrBranchId))
 
