@@ -425,7 +425,7 @@ Partial Public Class bClearingTransactions
                                            .PartyName = PartyName
                                        End With
                                    End If
-                                   .TrnProcessType = TransProcessEnum.Reversal
+                                   .TrnProcessType = TransProcessEnum.ClearingTransaction
                                    ' On failure both messages go to ErrorStr and the loop stops
                                    ' at ErrExit. The current clearing record is not rewritten
                                    ' with Status 2.
