@@ -248,9 +248,9 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
         Try
             myData = New CBSData.dTrnClgDetails
 
-            ' Or evaluates both conditions. The table is loaded when none is held yet or when
-            ' UpdateMode is Update.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Update Then
+            ' Or evaluates both conditions. A new row is added when no table is held yet or the
+            ' save is not an update of the held row (a voucher saved again adds its own row).
+            If rsMain Is Nothing Or UpdateMode <> DataUpdateEnum.Update Then
                 ' AutoID 0 loads the table by BranchCode and TrnDate so a row with the right
                 ' columns can be added. TrnDate must convert to Date.
                 GetRecord(BranchCode, TrnDate, 0)
