@@ -6823,10 +6823,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum VTypes
-        eOtherType
-        eGovernmentType
-        eLoanType
-        eBonaFideCurrentType
+        eOtherType = 1
+        eGovernmentType = 0
+        eLoanType = 5
+        eBonaFideCurrentType = 3
     End Enum
 
     Public Enum eIntBasedExDay
