@@ -267,3 +267,23 @@ CREATE TABLE ClearingSlipBooking (
   PRIMARY KEY (Auto)
 )
 GO
+-- Clearing details of a clearing voucher (bTrnClgDetails, written with the voucher by bDailyTransactions);
+-- CreditDate is set when the cheque is realised.
+CREATE TABLE TrnClgDetails (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Type smallint,
+  BankCode int,
+  Branch int,
+  CreditMultiIndicator smallint,
+  Marking smallint,
+  ReturnIndicator smallint,
+  ReturnCharges money,
+  BookingDate datetime,
+  CreditDate datetime,
+  LocalHome smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

@@ -98,6 +98,10 @@ Public Class ClearingJobTests
         Assert.Equal(2000D, realised.AccountMaster.ClearBalance)
         Dim returned As bAccounts = Balance(acs(1))
         Assert.Equal(0D, returned.AccountMaster.ClearBalance)
+        Dim back As New bOutwardReturn
+        Assert.True(back.GetRecord(recs(1), WorkingDate, 1))
+        Assert.Equal(2500D, back.Amount)
+        Assert.Equal(CInt(Insufficient), back.Reason1)
     End Sub
 
     Private Shared Function Balance(ByVal acno As Double) As bAccounts
@@ -112,7 +116,7 @@ Public Class ClearingJobTests
     Private Shared Function Cheque(ByVal acno As Double, ByVal bank As Integer, ByVal amount As Decimal, ByVal no As Integer) As bClearingTransactions
         Return New bClearingTransactions With {.BranchCode = 1, .Acno = acno, .Amount = amount, .ClgType = 1, .BankCode = bank,
             .ClgBranch = 1, .TrnType = 2, .CrDr = EnumClass.TransactionNatureEnum.ClearingCredit, .ChequeNumber = no, .ChequeDate = #12/10/2026#, .drawername = "DRAWER " & no,
-            .VoucherType = EnumClass.VoucherTypesEnum.OutwardClearingVoucher, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ConvClearingModule,
+            .VoucherType = EnumClass.VoucherTypesEnum.Clg_Transfer, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule,
             .CurrencyCode = "INR", .OperatorID = 1, .EntryNode = 3, .Particulars = "CLEARING"}
     End Function
 
