@@ -305,7 +305,7 @@ Partial Public Class bInwardClearingFile
 			TmpRow.Item("OWNBrCityCd") = OWNBrCityCd
 			TmpRow.Item("OWNBankCd") = OWNBankCd
 			TmpRow.Item("OWNBrCd") = OWNBrCd
-			TmpRow.Item("FLDATE") = IIf(IsDateNull(TmpRow.Item("FLDATE")), Convert.DBNull, TmpRow.Item("FLDATE"))
+			TmpRow.Item("FLDATE") = IIf(IsDateNull(FLDATE), Convert.DBNull, FLDATE)
 			TmpRow.Item("FLAMT") = FLAMT
 			TmpRow.Item("FLCHQNO") = FLCHQNO
 			TmpRow.Item("FLRBICD") = FLRBICD
