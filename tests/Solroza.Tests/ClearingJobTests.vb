@@ -104,6 +104,86 @@ Public Class ClearingJobTests
         Assert.Equal(CInt(Insufficient), back.Reason1)
     End Sub
 
+    <Fact>
+    Public Sub InwardChequesArePostedAndOneReturnedUnpaid()
+        Client.Run(AddressOf InwardScenario)
+    End Sub
+
+    Private Shared Sub InwardScenario()
+        ClearingMasters()
+        Dim checker As Integer = Setup()
+        Dim acno As Double = OpenSb("PRIYA NAIR", checker)
+        Deposit(acno, 3000D, checker)
+        Dim clear0 As Decimal = Balance(acno).AccountMaster.ClearBalance
+
+        ' Two cheques drawn on the account come in from the clearing house (city 1, bank 101's
+        ' branch 1 presenting), each matched to the account.
+        Dim items As New List(Of Integer)
+        For Each amt As Decimal In {1200D, 90000D}
+            Dim item As New bInwardClearingFile With {.ClgHouseId = 1, .ClgBankCityCd = 1, .ClgBankCd = 101, .ClgBrCd = 1,
+                .OWNBrCityCd = 1, .OWNBankCd = 900, .OWNBrCd = 1, .FLDATE = WorkingDate, .FLAMT = amt,
+                .FLCHQNO = 700001 + items.Count, .FLTRNCD = 10, .Status = 3, .BranchCode = 1, .MultipleAcNos = "", .Remarks = ""}
+            Assert.True(item.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            ' The new item's number is found in the clearing house's list (the latest of its cheque).
+            Dim auto As Integer = 0
+            For Each row As DataRow In New bInwardClearingFile().GetList(1).Rows
+                If CInt(row("FLCHQNO")) = item.FLCHQNO Then auto = Math.Max(auto, CInt(row("Auto")))
+            Next
+            Assert.True(item.UpdateAcNo(auto, acno, "INWARD CLEARING", 3, ""))
+            items.Add(auto)
+        Next
+
+        ' The first is debited to the account (its check stops at the inter-branch rule: an SB number
+        ' of branch 1 has no branch in it). A debit dated past the working date is refused.
+        Dim paid As bDailyTransactions = InwardDebit(acno, 1200D, 700001)
+        Assert.True(paid.InsertUpdateRecord(), paid.ErrorStr)
+        Dim late As bDailyTransactions = InwardDebit(acno, 90000D, 700002)
+        late.TrnDate = WorkingDate.AddDays(1)
+        Assert.False(late.IsValid())
+        Assert.StartsWith(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
+
+        ' It goes back to the presenting bank unpaid, for insufficient funds.
+        Dim ret As New bInwardReturn With {.BranchCode = 1, .TrnDate = WorkingDate, .Acno = acno, .ChequeNo = 700002,
+            .ChequeDate = #12/12/2026#, .BankCode = 101, .ClgBranchCode = 1, .ClgDate = WorkingDate, .Amount = 90000D,
+            .Reason1 = Insufficient, .Operator_Renamed = 1, .Supervisor = checker, .Authorised = 1, .CurrencyCode = "INR",
+            .CurrencyRate = 1, .CurrencyAmount = 90000D, .ClearBalance = clear0}
+        Assert.True(ret.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(1S, ret.NoofTimesChequeReturned(700002, acno))
+
+        Dim check As bAccounts = Balance(acno)
+        Assert.Equal(1200D, check.AccountMaster.ShadowDr)
+        Assert.Equal(clear0, check.AccountMaster.ClearBalance)
+        Dim loaded As New bInwardClearingFile
+        Assert.True(loaded.GetRecord(CShort(items(1))))
+        Assert.Equal(acno, loaded.AcNo)
+        Assert.Equal(WorkingDate, loaded.FLDATE)
+        Assert.Equal(90000D, loaded.FLAMT)
+    End Sub
+
+    ' A clearing debit of an inward cheque on the account, as the branch posts it.
+    Private Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
+        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1,
+            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = 2,
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule, .VoucherType = EnumClass.VoucherTypesEnum.InwardClearing,
+            .ChequeNumber = chq, .ChequeDate = #12/12/2026#, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount,
+            .Particulars = "INWARD CLEARING", .OperatorID = 1, .EntryNode = 3}
+        v.ClearingDetails.BankCode = 101 : v.ClearingDetails.Branch = "1" : v.ClearingDetails.ClearingType = 1
+        Return v
+    End Function
+
+    ' Funds the account through outward clearing: a cheque lodged, passed, lotted, posted and realised.
+    Private Shared Sub Deposit(ByVal acno As Double, ByVal amount As Decimal, ByVal checker As Integer)
+        Dim chq As bClearingTransactions = Cheque(acno, 102, amount, 601)
+        Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
+        Dim rec As Integer = chq.TrnAuto
+        Assert.True(New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}.PassTrn(1, rec, WorkingDate))
+        Assert.True(New bClearingTransactions().GenerateLotEntry(1, 1S, "12/14/2026^" & rec & "^0^1|", 1))
+        Dim post As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(post.PostClearing(1, WorkingDate, Nothing, rec), post.ErrorStr)
+        Dim release As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(release.ReleaseClearing(1, WorkingDate, Nothing, rec), release.ErrorStr)
+    End Sub
+
     Private Shared Function Balance(ByVal acno As Double) As bAccounts
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(acno))
@@ -155,6 +235,20 @@ Public Class ClearingJobTests
         If Not IsDate(branch.ClgPresentationDt) Then
             branch.ClgPresentationDt = WorkingDate
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        ' Passing levels are kept per branch grade; admin's level 9 may post on accounts of
+        ' other branches (an SB number of branch 1 reads as another branch's).
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        If Not pl.GetRecord(9S, 1S, "INR") OrElse pl.IBEntryAllowed = 0 Then
+            pl.Code = 9 : pl.BranchGrade = 1 : pl.CurrencyCode = "INR" : pl.IBEntryAllowed = 1
+            If pl.CreditTransfer = 0 Then
+                pl.CreditCash = 100000D : pl.CreditTransfer = 100000D : pl.DebitCash = 100000D : pl.DebitTransfer = 100000D
+            End If
+            Assert.True(pl.InsertUpdateRecord())
         End If
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("checker") Then
