@@ -153,8 +153,18 @@ Public Class ClearingJobTests
         Dim check As bAccounts = Balance(acno)
         Assert.Equal(1200D, check.AccountMaster.ShadowDr)
         Assert.Equal(clear0, check.AccountMaster.ClearBalance)
+        ' The items are marked: the first posted, the second returned.
+        For i As Integer = 0 To 1
+            Dim item As New bInwardClearingFile
+            Assert.True(item.GetRecord(CShort(items(i))))
+            If i = 0 Then item.Posted = 1 Else item.Remarks = "RETURNED"
+            Assert.True(item.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
         Dim loaded As New bInwardClearingFile
+        Assert.True(loaded.GetRecord(CShort(items(0))))
+        Assert.Equal(1, loaded.Posted)
         Assert.True(loaded.GetRecord(CShort(items(1))))
+        Assert.Equal("RETURNED", loaded.Remarks)
         Assert.Equal(acno, loaded.AcNo)
         Assert.Equal(WorkingDate, loaded.FLDATE)
         Assert.Equal(90000D, loaded.FLAMT)
