@@ -1273,7 +1273,7 @@ Public Class bCities
     End Sub
 
     ''' <summary>
-    ''' This takes the next BatchID running number, used to group one save's history entries.
+    ''' This takes the next change-history batch number (CORRECTIONBATCH), used to group one save's history entries.
     ''' </summary>
     Private Function GetCorrectionBatchID() As Integer
         Dim objRunningNumbers As New bRunningNumbers

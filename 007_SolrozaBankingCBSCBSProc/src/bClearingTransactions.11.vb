@@ -284,18 +284,18 @@ Partial Public Class bClearingTransactions
 
                If VB.IsNothing(iClgType) Then
                    If VB.IsNothing(vrlgRecNo) Then
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate)
                    Else
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, lgAutoNo:=vrlgRecNo) 'Do Not Remove This Flag
                    End If
                ElseIf Not VB.IsNothing(iClgType) Then
                    If VB.IsNothing(vrlgRecNo) Then
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, iClgType:=iClgType)
                    Else
-                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.CreditAutoPosting_OtherThanPendingForfiltration, _
+                       dtClg = GetListForPosting_Cr(ClearingPostCreditEnum.Posting_Cr, _
                                        BranchID, vrClgDate, iClgType, vrlgRecNo)
                    End If
                End If
@@ -425,7 +425,7 @@ Partial Public Class bClearingTransactions
                                            .PartyName = PartyName
                                        End With
                                    End If
-                                   .TrnProcessType = TransProcessEnum.Reversal
+                                   .TrnProcessType = TransProcessEnum.ClearingTransaction
                                    ' On failure both messages go to ErrorStr and the loop stops
                                    ' at ErrExit. The current clearing record is not rewritten
                                    ' with Status 2.

@@ -1,0 +1,299 @@
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J11 outward and J12 inward clearing, run as the client runs them on the SQL Server stand-in:
+' the clearing masters of city 1 (lot size, two other banks with a branch each, return reasons),
+' cheques lodged for collection, lotted, one realised and one returned; inward items loaded.
+Public Class ClearingJobTests
+
+    Private Shared Insufficient As Short
+
+    ' Other banks of city 1 and one branch of each, entered once and re-used.
+    Private Shared Sub ClearingMasters()
+        Dim city As New bCities
+        Assert.True(city.GetRecord(1S))
+        If city.ClgType1Lotsize = 0 Then
+            city.ClgType1Lotsize = 10
+            Assert.True(city.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        For Each code As Integer In {101, 102}
+            Dim bank As New bClearingBanks
+            If Not bank.CheckDuplicate(1S, code) Then
+                bank.CityCode = 1 : bank.Code = code : bank.Name = "CITY BANK " & code : bank.City = "MUMBAI"
+                bank.ClgHouse1 = "1"c : bank.ClgHouse2 = "0"c : bank.ClgHouse3 = "0"c : bank.ClgHouse4 = "0"c
+                bank.CorrectedOpr = 1 : bank.CorrectedNode = 3
+                Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+            Dim branch As New bClearingBranches
+            If Not branch.CheckDuplicate(1S, code, 1) Then
+                branch.CityCode = 1 : branch.BankCode = code : branch.Code = 1 : branch.Name = "FORT"
+                branch.ClearingApplicable = "111111" : branch.CorrectedOpr = 1 : branch.CorrectedNode = 3
+                Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+        Next
+        ' Return reasons are kept per UI language; the client runs in en-US.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("en-US")
+        Try
+            For Each head As String In {"REFER TO DRAWER", "FUNDS INSUFFICIENT"}
+                If ReasonCode(head) < 0 Then
+                    Dim reason As New breturnreason With {.reasonhead = head, .subpatternNo = ""}
+                    Assert.True(reason.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+                End If
+            Next
+            Insufficient = ReasonCode("FUNDS INSUFFICIENT")
+        Finally
+            Threading.Thread.CurrentThread.CurrentUICulture = culture
+        End Try
+    End Sub
+
+    Private Shared Function ReasonCode(ByVal head As String) As Short
+        Dim list As DataTable = New breturnreason().GetList(EnumClass.myListOptions.ListCodeAndDescription)
+        If list IsNot Nothing Then
+            For Each row As DataRow In list.Rows
+                If row("reasonhead").ToString() = head Then Return CShort(row("code"))
+            Next
+        End If
+        Return -1
+    End Function
+
+    <Fact>
+    Public Sub ChequesLodgedForCollectionAreLottedRealisedAndReturned()
+        Client.Run(AddressOf OutwardScenario)
+    End Sub
+
+    Private Shared Sub OutwardScenario()
+        ClearingMasters()
+        Dim checker As Integer = Setup()
+        Dim acs As Double() = {OpenSb("NINA PAI", checker), OpenSb("OMAR SHAH", checker)}
+        Dim recs As New List(Of Integer)
+        For i As Integer = 0 To 1
+            Dim chq As bClearingTransactions = Cheque(acs(i), 101 + i, 2000D + i * 500D, 501 + i)
+            Assert.True(chq.IsValid(), chq.ErrorStr)
+            Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
+            recs.Add(chq.TrnAuto)
+            Dim pass As New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
+            Assert.True(pass.PassTrn(1, chq.TrnAuto, WorkingDate), pass.ErrorStr)
+        Next
+        ' A cheque on a branch the clearing bank does not have is refused.
+        Dim wrong As bClearingTransactions = Cheque(acs(0), 101, 100D, 503)
+        wrong.ClgBranch = 9
+        Assert.False(wrong.IsValid())
+        Assert.Equal(wrong.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0310") & "|", wrong.ErrorStr)
+
+        Dim lot As New bClearingTransactions
+        Assert.True(lot.GenerateLotEntry(1, 1S, "12/14/2026^" & recs(0) & "^0^2|", 1), lot.ErrorStr)
+        Dim post As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(post.PostClearing(1, WorkingDate), post.ErrorStr)
+        For i As Integer = 0 To 1
+            Assert.Equal(2000D + i * 500D, Balance(acs(i)).AccountMaster.ShadowCr)
+        Next
+
+        ' The second cheque comes back unpaid for insufficient funds; the first is realised.
+        Dim ret As New bClearingTransactions With {.OperatorID = 1, .Supervisor = checker, .EntryNode = 3}
+        Assert.True(ret.PostReturnMarking("1^12/14/2026^" & recs(1) & "^" & Insufficient & "|"), ret.ErrorStr)
+        Dim release As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(release.ReleaseClearing(1, WorkingDate, Nothing, recs(0)), release.ErrorStr)
+        Dim realised As bAccounts = Balance(acs(0))
+        Assert.Equal(2000D, realised.AccountMaster.ClearBalance)
+        Dim returned As bAccounts = Balance(acs(1))
+        Assert.Equal(0D, returned.AccountMaster.ClearBalance)
+        Dim back As New bOutwardReturn
+        Assert.True(back.GetRecord(recs(1), WorkingDate, 1))
+        Assert.Equal(2500D, back.Amount)
+        Assert.Equal(CInt(Insufficient), back.Reason1)
+    End Sub
+
+    <Fact>
+    Public Sub InwardChequesArePostedAndOneReturnedUnpaid()
+        Client.Run(AddressOf InwardScenario)
+    End Sub
+
+    Private Shared Sub InwardScenario()
+        ClearingMasters()
+        Dim checker As Integer = Setup()
+        Dim acno As Double = OpenSb("PRIYA NAIR", checker)
+        Deposit(acno, 3000D, checker)
+        Dim clear0 As Decimal = Balance(acno).AccountMaster.ClearBalance
+
+        ' Two cheques drawn on the account come in from the clearing house (city 1, bank 101's
+        ' branch 1 presenting), each matched to the account.
+        Dim items As New List(Of Integer)
+        For Each amt As Decimal In {1200D, 90000D}
+            Dim item As New bInwardClearingFile With {.ClgHouseId = 1, .ClgBankCityCd = 1, .ClgBankCd = 101, .ClgBrCd = 1,
+                .OWNBrCityCd = 1, .OWNBankCd = 900, .OWNBrCd = 1, .FLDATE = WorkingDate, .FLAMT = amt,
+                .FLCHQNO = 700001 + items.Count, .FLTRNCD = 10, .Status = 3, .BranchCode = 1, .MultipleAcNos = "", .Remarks = ""}
+            Assert.True(item.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            ' The new item's number is found in the clearing house's list (the latest of its cheque).
+            Dim auto As Integer = 0
+            For Each row As DataRow In New bInwardClearingFile().GetList(1).Rows
+                If CInt(row("FLCHQNO")) = item.FLCHQNO Then auto = Math.Max(auto, CInt(row("Auto")))
+            Next
+            Assert.True(item.UpdateAcNo(auto, acno, "INWARD CLEARING", 3, ""))
+            items.Add(auto)
+        Next
+
+        ' The first is debited to the account (its check stops at the inter-branch rule: an SB number
+        ' of branch 1 has no branch in it). A debit dated past the working date is refused.
+        Dim paid As bDailyTransactions = InwardDebit(acno, 1200D, 700001)
+        Assert.True(paid.InsertUpdateRecord(), paid.ErrorStr)
+        Dim late As bDailyTransactions = InwardDebit(acno, 90000D, 700002)
+        late.TrnDate = WorkingDate.AddDays(1)
+        Assert.False(late.IsValid())
+        Assert.StartsWith(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
+
+        ' It goes back to the presenting bank unpaid, for insufficient funds.
+        Dim ret As New bInwardReturn With {.BranchCode = 1, .TrnDate = WorkingDate, .Acno = acno, .ChequeNo = 700002,
+            .ChequeDate = #12/12/2026#, .BankCode = 101, .ClgBranchCode = 1, .ClgDate = WorkingDate, .Amount = 90000D,
+            .Reason1 = Insufficient, .Operator_Renamed = 1, .Supervisor = checker, .Authorised = 1, .CurrencyCode = "INR",
+            .CurrencyRate = 1, .CurrencyAmount = 90000D, .ClearBalance = clear0}
+        Assert.True(ret.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(1S, ret.NoofTimesChequeReturned(700002, acno))
+
+        Dim check As bAccounts = Balance(acno)
+        Assert.Equal(1200D, check.AccountMaster.ShadowDr)
+        Assert.Equal(clear0, check.AccountMaster.ClearBalance)
+        ' The items are marked: the first posted, the second returned.
+        For i As Integer = 0 To 1
+            Dim item As New bInwardClearingFile
+            Assert.True(item.GetRecord(CShort(items(i))))
+            If i = 0 Then item.Posted = 1 Else item.Remarks = "RETURNED"
+            Assert.True(item.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        Dim loaded As New bInwardClearingFile
+        Assert.True(loaded.GetRecord(CShort(items(0))))
+        Assert.Equal(1, loaded.Posted)
+        Assert.True(loaded.GetRecord(CShort(items(1))))
+        Assert.Equal("RETURNED", loaded.Remarks)
+        Assert.Equal(acno, loaded.AcNo)
+        Assert.Equal(WorkingDate, loaded.FLDATE)
+        Assert.Equal(90000D, loaded.FLAMT)
+    End Sub
+
+    ' A clearing debit of an inward cheque on the account, as the branch posts it.
+    Private Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
+        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1,
+            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = 2,
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule, .VoucherType = EnumClass.VoucherTypesEnum.InwardClearing,
+            .ChequeNumber = chq, .ChequeDate = #12/12/2026#, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount,
+            .Particulars = "INWARD CLEARING", .OperatorID = 1, .EntryNode = 3}
+        v.ClearingDetails.BankCode = 101 : v.ClearingDetails.Branch = "1" : v.ClearingDetails.ClearingType = 1
+        Return v
+    End Function
+
+    ' Funds the account through outward clearing: a cheque lodged, passed, lotted, posted and realised.
+    Private Shared Sub Deposit(ByVal acno As Double, ByVal amount As Decimal, ByVal checker As Integer)
+        Dim chq As bClearingTransactions = Cheque(acno, 102, amount, 601)
+        Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
+        Dim rec As Integer = chq.TrnAuto
+        Assert.True(New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}.PassTrn(1, rec, WorkingDate))
+        Assert.True(New bClearingTransactions().GenerateLotEntry(1, 1S, "12/14/2026^" & rec & "^0^1|", 1))
+        Dim post As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(post.PostClearing(1, WorkingDate, Nothing, rec), post.ErrorStr)
+        Dim release As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
+        Assert.True(release.ReleaseClearing(1, WorkingDate, Nothing, rec), release.ErrorStr)
+    End Sub
+
+    Private Shared Function Balance(ByVal acno As Double) As bAccounts
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(acno))
+        Return ac
+    End Function
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const ClearingHead As Double = 9999001001101
+
+    Private Shared Function Cheque(ByVal acno As Double, ByVal bank As Integer, ByVal amount As Decimal, ByVal no As Integer) As bClearingTransactions
+        Return New bClearingTransactions With {.BranchCode = 1, .Acno = acno, .Amount = amount, .ClgType = 1, .BankCode = bank,
+            .ClgBranch = 1, .TrnType = 2, .CrDr = EnumClass.TransactionNatureEnum.ClearingCredit, .ChequeNumber = no, .ChequeDate = #12/10/2026#, .drawername = "DRAWER " & no,
+            .VoucherType = EnumClass.VoucherTypesEnum.Clg_Transfer, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule,
+            .CurrencyCode = "INR", .OperatorID = 1, .EntryNode = 3, .Particulars = "CLEARING"}
+    End Function
+
+    ' The posting procedures (created by the client with the bank in day-end mode), the clearing GL
+    ' head of city 1, branch 1's presentation date and a checker; gives the checker's user code.
+    Private Shared Function Setup() As Integer
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        bank.SystemLock = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim msg As String = ""
+            Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
+            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+        Finally
+            Assert.True(New bDayBegin().OpenBankSystemLock())
+        End Try
+        Dim head As New bGLPL
+        If Not head.GetRecord(ClearingHead) Then
+            Dim ac As New bAccounts With {.AcNo = ClearingHead, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+                .Name = "CLEARING ACCOUNT", .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+            Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+            Assert.True(New bAccountCodes With {.Acno = ClearingHead, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            head.AcNo = ClearingHead : head.BranchCode = 1 : head.IsNewGLPLEntry_UPdate = True
+            Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim city As New bCities
+        Assert.True(city.GetRecord(1S))
+        If city.ClearingGLAc <> ClearingHead Then
+            city.ClearingGLAc = ClearingHead
+            Assert.True(city.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1))
+        If Not IsDate(branch.ClgPresentationDt) Then
+            branch.ClgPresentationDt = WorkingDate
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        ' Passing levels are kept per branch grade; admin's level 9 may post on accounts of
+        ' other branches (an SB number of branch 1 reads as another branch's).
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        If Not pl.GetRecord(9S, 1S, "INR") OrElse pl.IBEntryAllowed = 0 Then
+            pl.Code = 9 : pl.BranchGrade = 1 : pl.CurrencyCode = "INR" : pl.IBEntryAllowed = 1
+            If pl.CreditTransfer = 0 Then
+                pl.CreditCash = 100000D : pl.CreditTransfer = 100000D : pl.DebitCash = 100000D : pl.DebitTransfer = 100000D
+            End If
+            Assert.True(pl.InsertUpdateRecord())
+        End If
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("checker") Then
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("checker"))
+        End If
+        Return user.Code
+    End Function
+
+    ' An authorised customer with a passed SB account (type 10).
+    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
+        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        ac.AllowAccessFromOtherBranch = 1 ' its number does not carry branch 1 (gBranchCode reads 13-digit numbers)
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        ' The opening screens are done: the client marks the process over.
+        ac.ProcessOver = 1
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+End Class
