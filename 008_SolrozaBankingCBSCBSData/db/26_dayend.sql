@@ -17,15 +17,7 @@ GO
 
 -- What the day-end list of unauthorised entries (dBranchDayEnd.GetUnAuthorisedListForDayEnd) counts
 -- in other areas' tables: each made here, with the columns the counts name, only where no area file
--- loaded before this one made it.
-IF OBJECT_ID('TrnSPL') IS NULL
-CREATE TABLE TrnSPL (
-  TrnNo int,
-  TrnDate datetime,
-  BranchCode int,
-  MOFDiffAmt money
-)
-GO
+-- loaded before this one made it (TrnSpl is 34_budget.sql's).
 IF OBJECT_ID('TrnLocker') IS NULL
 CREATE TABLE TrnLocker (
   Auto int,
