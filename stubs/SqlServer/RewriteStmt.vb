@@ -21,7 +21,9 @@ Partial Public Module Rewrite
                 End While
                 If k < l.Count AndAlso l(k).Is("TABLE") Then CreateTable(l)
                 If k < l.Count AndAlso l(k).Is("INDEX") Then CreateIndex(l, k)
-            Case "ALTER" : If l.Count > 3 AndAlso l(1).Is("TABLE") Then AlterTable(l)
+            Case "ALTER"
+                If l.Count > 3 AndAlso l(1).Is("TABLE") Then AlterTable(l)
+                If l.Count > 1 AndAlso l(1).Is("VIEW") Then l(0) = Raw("CREATE OR REPLACE")
         End Select
     End Sub
 
