@@ -150,21 +150,6 @@ Public Class DayEndJobTests
         Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
-    Private Shared Sub CreatePostingProcedures()
-        SetBankLock(1)
-        Try
-            Dim msg As String = ""
-            Dim db As New dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-            Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
-            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
-            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
-    End Sub
 
     Private Shared Sub SetBankLock(ByVal value As Short)
         Dim bank As New bBankParameters

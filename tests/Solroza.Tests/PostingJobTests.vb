@@ -86,24 +86,6 @@ Public Class PostingJobTests
         Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", v.ErrorStr)
     End Sub
 
-    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
-    Private Shared Sub CreatePostingProcedures()
-        Dim bank As New bBankParameters
-        Assert.True(bank.GetRecord())
-        bank.SystemLock = 1
-        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Try
-            Dim msg As String = ""
-            Dim db As New dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-            Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
-            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
-            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
-    End Sub
 
     ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row with the
     ' branch copies.

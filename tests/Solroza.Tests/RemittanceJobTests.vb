@@ -154,21 +154,6 @@ Public Class RemittanceJobTests
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J13 REMITTANCE", .OperatorID = 1, .EntryNode = 3}
     End Function
 
-    ' The client creates the posting procedures at its start, with the bank in day-end mode, then opens it.
-    Private Shared Sub CreatePostingProcedures()
-        Dim bank As New bBankParameters
-        Assert.True(bank.GetRecord())
-        bank.SystemLock = 1
-        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Try
-            Dim msg As String = ""
-            Dim db As New dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
-    End Sub
 
     ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
     Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)

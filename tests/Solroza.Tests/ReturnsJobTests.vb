@@ -200,21 +200,6 @@ Public Class ReturnsJobTests
     Private Const CrHead As Double = 9999001003502
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
 
-    ' The client creates the posting procedures at its start, with the bank in day-end mode (as J07).
-    Private Shared Sub CreatePostingProcedures()
-        Dim bank As New bBankParameters
-        Assert.True(bank.GetRecord())
-        bank.SystemLock = 1
-        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Try
-            Dim msg As String = ""
-            Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
-    End Sub
 
     ' A GL head of type 1 with its statistical codes and GL/PL row (as J07 opens one).
     Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
