@@ -106,20 +106,6 @@ Public Class CashJobTests
     End Function
 
 
-    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
-        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
-        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
-        Assert.True(pl.InsertUpdateRecord())
-    End Sub
 
     ' A cash receipt (option 1) or payment (option 2) at the teller's counter with its daily voucher,
     ' as the client fills them after the account check.

@@ -25,4 +25,25 @@ Friend Module ClientSetup
         End Try
     End Sub
 
+    ' The passing limits of a user level at the branch's grade.
+    Public Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal, Optional ByVal branchCode As Integer = 1)
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(branchCode))
+        ' Passing levels are kept per branch grade (grade 0 is stored as no grade), so the branch gets grade 1.
+        If Val(branch.BranchGrade) = 0 Then
+            branch.BranchGrade = "1"
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim pl As New bPassingLevel
+        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
+        pl.Code = level
+        pl.BranchGrade = CShort(Val(branch.BranchGrade))
+        pl.CurrencyCode = "INR"
+        pl.CreditCash = limit
+        pl.CreditTransfer = limit
+        pl.DebitCash = limit
+        pl.DebitTransfer = limit
+        Assert.True(pl.InsertUpdateRecord())
+    End Sub
+
 End Module

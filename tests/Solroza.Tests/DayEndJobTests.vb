@@ -172,18 +172,6 @@ Public Class DayEndJobTests
         Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, 1S, "INR")
-        pl.Code = level
-        pl.BranchGrade = 1S
-        pl.CurrencyCode = "INR"
-        pl.CreditCash = limit
-        pl.CreditTransfer = limit
-        pl.DebitCash = limit
-        pl.DebitTransfer = limit
-        Assert.True(pl.InsertUpdateRecord())
-    End Sub
 
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
         Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount)

@@ -114,26 +114,6 @@ Public Class PostingJobTests
         Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' The passing level's transfer and cash limits for branch 1's grade, entered or updated.
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
-        ' Passing levels are kept per branch grade (grade 0 is stored as no grade), so branch 1 gets grade 1.
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
-        pl.Code = level
-        pl.BranchGrade = CShort(Val(branch.BranchGrade))
-        pl.CurrencyCode = "INR"
-        pl.CreditCash = limit
-        pl.CreditTransfer = limit
-        pl.DebitCash = limit
-        pl.DebitTransfer = limit
-        Assert.True(pl.InsertUpdateRecord())
-    End Sub
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer

@@ -25,7 +25,7 @@ Public Class RemittanceJobTests
         CreatePostingProcedures()
         CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "J13 BRANCH", "J13")
-        SetPassingLimit(9, 100000D)
+        SetPassingLimit(9, 100000D, Br)
         OpenHead(DDHead, "J13 DRAFTS PAYABLE")
         OpenHead(FundHead, "J13 FUNDING")
         DraftParameters()
@@ -155,20 +155,6 @@ Public Class RemittanceJobTests
     End Function
 
 
-    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(Br))
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
-        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
-        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
-        Assert.True(pl.InsertUpdateRecord())
-    End Sub
 
     ' Savings accounts (type 10) may take their first entry by transfer.
     Private Shared Sub FirstEntryByTransfer()

@@ -213,20 +213,6 @@ Public Class ReturnsJobTests
         Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' The passing level's limits for branch 1's grade (as J07 sets them).
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, CShort(Val(branch.BranchGrade)), "INR")
-        pl.Code = level : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
-        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
-        Assert.True(pl.InsertUpdateRecord())
-    End Sub
 
     Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
         Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
