@@ -6,7 +6,7 @@ Imports System.IO
 Imports System.Net.Sockets
 Imports System.Threading
 
-Friend Class TdsSession
+Partial Friend Class TdsSession
     Private ReadOnly client As TcpClient
     Private ReadOnly net As Stream
     Private ReadOnly out As TdsOut
@@ -193,11 +193,16 @@ Friend Class TdsSession
             Select Case m.Type
                 Case 1
                     Dim sql = Encoding.Unicode.GetString(m.Data, CInt(r.BaseStream.Position), m.Data.Length - CInt(r.BaseStream.Position))
-                    sink.SchemaOnly = sql.IndexOf("FMTONLY ON", StringComparison.OrdinalIgnoreCase) >= 0
-                    Run(sink, Sub() engine.ExecuteBatch(sql, New List(Of SqlParam)(), sink))
+                    If Not BulkBatch(sql, sink) Then
+                        sink.SchemaOnly = sql.IndexOf("FMTONLY ON", StringComparison.OrdinalIgnoreCase) >= 0
+                        Run(sink, Sub() engine.ExecuteBatch(sql, New List(Of SqlParam)(), sink))
+                    End If
                     TxnEnv(before)
                     sink.Finish(&HFD, False)
                 Case 3 : Rpc(r, sink, before)
+                Case 7
+                    BulkLoad(m.Data, sink)
+                    sink.Finish(&HFD, False)
                 Case 14 : TransactionRequest(r, sink)
                 Case Else
                     sink.Error(New TdsException("The stand-in does not take TDS packets of type " & m.Type & ".", 8009))
