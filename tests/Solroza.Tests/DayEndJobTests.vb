@@ -47,7 +47,7 @@ Public Class DayEndJobTests
         End Try
     End Sub
 
-    <Fact(Skip:="The day begin copies the day's vouchers to the month table by SqlBulkCopy (sp_tablecollations_100, then a TDS bulk load), which the SQL Server stand-in does not carry yet")>
+    <Fact(Skip:="DayBegin works on the whole bank: it moves the day's vouchers to the month table and every branch to the next date, which the other job tests sharing the database do not survive. Without this Skip it passes alone on a new database (--filter DayEndJobTests)")>
     Public Sub TheDayBeginsOnTheNextWorkingDayAndTheOldDateIsClosed()
         Client.Run(AddressOf DayBeginScenario)
     End Sub
