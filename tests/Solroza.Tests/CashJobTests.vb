@@ -71,7 +71,7 @@ Public Class CashJobTests
             branch.CashierWindowOption = EnumClass.CashierWindowEnumClass.LivewithCashReg
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
-        OpenHead(TellerGL, "J08 TELLER CASH")
+        OpenHead(TellerGL, "J08 TELLER CASH", 1, EnumClass.eAccountNature.ccTellerType)
 
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode(alpha) Then
@@ -151,20 +151,5 @@ Public Class CashJobTests
         Return ac.AcNo
     End Function
 
-    ' A GL head of type 1 (the teller's cash): its account row with its statistical codes, then its
-    ' GL/PL row with the branch copies.
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
-            .Name = name, .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno
-        head.BranchCode = 1
-        head.AccountNature = EnumClass.eAccountNature.ccTellerType
-        head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 End Class

@@ -46,4 +46,21 @@ Friend Module ClientSetup
         Assert.True(pl.InsertUpdateRecord())
     End Sub
 
+    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row with the
+    ' branch copies. Opened once; a later call finds it.
+    Public Sub OpenHead(ByVal acno As Double, ByVal name As String, Optional ByVal branchCode As Integer = 1,
+                        Optional ByVal nature As EnumClass.eAccountNature = 0)
+        Dim head As New bGLPL
+        If head.GetRecord(acno) Then Return
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = branchCode, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+            .Name = name, .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
+        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
+        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = branchCode}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        head.AcNo = acno
+        head.BranchCode = branchCode
+        head.AccountNature = nature
+        head.IsNewGLPLEntry_UPdate = True
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
 End Module

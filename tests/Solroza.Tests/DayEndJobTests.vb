@@ -104,8 +104,8 @@ Public Class DayEndJobTests
     Private Shared Sub Prepare()
         CreatePostingProcedures()
         OpenBranch()
-        OpenHead(DrHead, "J26 TRANSFER DEBITS")
-        OpenHead(CrHead, "J26 TRANSFER CREDITS")
+        OpenHead(DrHead, "J26 TRANSFER DEBITS", Branch)
+        OpenHead(CrHead, "J26 TRANSFER CREDITS", Branch)
         SetPassingLimit(9, 100000D)
     End Sub
 
@@ -158,19 +158,6 @@ Public Class DayEndJobTests
         Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' A GL head of type 1 on branch 26 with its statistical codes and branch copies.
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = Branch, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
-            .Name = name, .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = Branch}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno
-        head.BranchCode = Branch
-        head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer

@@ -87,32 +87,6 @@ Public Class PostingJobTests
     End Sub
 
 
-    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row with the
-    ' branch copies.
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts
-        ac.AcNo = acno
-        ac.BranchCode = 1
-        ac.AcType = 1
-        ac.BaseType = 1
-        ac.CurrencyCode = "INR"
-        ac.Name = name
-        ac.OpeningDate = WorkingDate
-        ac.ProcessOver = 1
-        ac.BalanceVisibleLevel = "0"
-        ac.AllowAccessFromOtherBranch = 1
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Dim codes As New bAccountCodes
-        codes.Acno = acno
-        codes.BranchCode = 1
-        Assert.True(codes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno
-        head.BranchCode = 1
-        head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.

@@ -26,8 +26,8 @@ Public Class RemittanceJobTests
         CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "J13 BRANCH", "J13")
         SetPassingLimit(9, 100000D, Br)
-        OpenHead(DDHead, "J13 DRAFTS PAYABLE")
-        OpenHead(FundHead, "J13 FUNDING")
+        OpenHead(DDHead, "J13 DRAFTS PAYABLE", Br)
+        OpenHead(FundHead, "J13 FUNDING", Br)
         DraftParameters()
         Dim first As Integer = DraftStock()
 
@@ -196,18 +196,5 @@ Public Class RemittanceJobTests
         Return ac.AcNo
     End Function
 
-    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row.
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = Br, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
-            .Name = name, .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = Br}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno
-        head.BranchCode = Br
-        head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 End Class

@@ -201,17 +201,6 @@ Public Class ReturnsJobTests
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
 
 
-    ' A GL head of type 1 with its statistical codes and GL/PL row (as J07 opens one).
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = name,
-            .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno : head.BranchCode = 1 : head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 
     Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions

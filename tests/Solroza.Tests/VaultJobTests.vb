@@ -109,18 +109,5 @@ Public Class VaultJobTests
         Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' A GL head of type 1 for a vault: its account row and statistical codes, then its GL/PL row.
-    Private Shared Sub OpenHead(ByVal acno As Double, ByVal name As String)
-        Dim head As New bGLPL
-        If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = name,
-            .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-        Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-        Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        head.AcNo = acno
-        head.BranchCode = 1
-        head.IsNewGLPLEntry_UPdate = True
-        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
 End Class
