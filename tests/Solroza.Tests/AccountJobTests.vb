@@ -43,17 +43,6 @@ Public Class AccountJobTests
         Return no
     End Function
 
-    ' A checker with passing level 1 (the starting admin, level 9, enters the accounts).
-    Private Shared Function Checker() As Integer
-        Dim user As New bUsers
-        If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
-                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
-            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(user.GetRecordbyAlphacode("checker"))
-        End If
-        Return user.Code
-    End Function
 
     Private Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts

@@ -260,14 +260,7 @@ Public Class ClearingJobTests
             End If
             Assert.True(pl.InsertUpdateRecord())
         End If
-        Dim user As New bUsers
-        If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
-                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
-            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(user.GetRecordbyAlphacode("checker"))
-        End If
-        Return user.Code
+        Return Checker()
     End Function
 
     ' An authorised customer with a passed SB account (type 10).

@@ -63,4 +63,16 @@ Friend Module ClientSetup
         Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
+    ' A checker with passing level 1 (the starting admin, level 9, enters what it passes); entered once.
+    Public Function Checker() As Integer
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("checker") Then
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("checker"))
+        End If
+        Return user.Code
+    End Function
+
 End Module

@@ -102,16 +102,5 @@ Public Class DepositJobTests
         Return ac.AcNo
     End Function
 
-    ' A checker with passing level 1 (the starting admin, level 9, enters).
-    Private Shared Function Checker() As Integer
-        Dim user As New bUsers
-        If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
-                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
-            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(user.GetRecordbyAlphacode("checker"))
-        End If
-        Return user.Code
-    End Function
 
 End Class

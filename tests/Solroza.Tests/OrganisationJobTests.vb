@@ -99,17 +99,6 @@ Public Class OrganisationJobTests
         Return CShort(list().Select("Name = '" & name & "'")(0)("Code"))
     End Function
 
-    ' The checker as AccountJobTests enters it (level 1).
-    Private Shared Function Checker() As Integer
-        Dim user As New bUsers
-        If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
-                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
-            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(user.GetRecordbyAlphacode("checker"))
-        End If
-        Return user.code
-    End Function
 
     <Fact>
     Public Sub BankAndBranchOneAreReadBack()

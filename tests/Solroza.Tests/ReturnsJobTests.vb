@@ -217,13 +217,7 @@ Public Class ReturnsJobTests
             .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-        Dim user As New bUsers
-        If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
-                .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
-            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(user.GetRecordbyAlphacode("checker"))
-        End If
+        Dim checkerCode As Integer = Checker()
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, 10)
@@ -234,7 +228,7 @@ Public Class ReturnsJobTests
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = user.Code, .AuthoNode = 3}
+        Dim pass As New bAccounts With {.Supervisor = checkerCode, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
     End Function
