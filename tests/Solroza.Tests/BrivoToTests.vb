@@ -22,7 +22,8 @@ Public Class BrivoToTests
             Try
                 Dim sBase As String = $"http://127.0.0.1:{iPort}/AutoHighmark.asmx"
                 Dim sWsdl As String = Nothing
-                Using wc As New WebClient
+                ' Straight to this machine's loopback, past any http_proxy of the environment (a proxy answers 502 for it).
+                Using wc As New WebClient With {.Proxy = Nothing}
                     For i As Integer = 1 To 60
                         Try
                             sWsdl = wc.DownloadString(sBase & "?WSDL")
