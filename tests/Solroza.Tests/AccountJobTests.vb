@@ -34,7 +34,7 @@ Public Class AccountJobTests
         Assert.Equal(lien.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1008") & "|", lien.ErrorStr)
     End Sub
 
-    Private Shared Function NewCustomer(ByVal name As String) As Integer
+    Friend Shared Function NewCustomer(ByVal name As String) As Integer
         Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
             .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
@@ -44,7 +44,7 @@ Public Class AccountJobTests
     End Function
 
 
-    Private Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
+    Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, 10)
@@ -156,7 +156,7 @@ Public Class AccountJobTests
 
     ' A transfer batch Dr GL head / Cr the account, entered and passed as the posting job does it (the
     ' client creates the posting procedures in day-end mode; admin's passing level gets its limits).
-    Private Shared Sub Credit(ByVal acno As Double, ByVal amount As Decimal)
+    Friend Shared Sub Credit(ByVal acno As Double, ByVal amount As Decimal)
         Const head As Double = 9999001000706
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
