@@ -165,7 +165,7 @@ Partial Public Class ClsReport2
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPWITHBYLOOSECHEQUE", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPWITHBYLOOSECHEQUE", SpParam, False, 0, True)
 
                     End If
 
@@ -221,7 +221,7 @@ Partial Public Class ClsReport2
                         SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTrnPassUnderDiscretion", SpParam, False, 0, True)
+                        dssharetransactions = OpenDataTableWithStoredProc("VSTL_REPEXCPTrnPassUnderDiscretion", SpParam, False, 0, True)
 
                     End If
                     ' This exit does not set BlnData. The Finally block's cleanup then follows the
@@ -441,7 +441,7 @@ Partial Public Class ClsReport2
 
                         ' The two databases use different procedure names here, as in several
                         ' other cases. Keep each pair in step when one is changed.
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPChargesLeakageInforMation", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPChargesLeakageInforMation", SpParam, False, 0, True)
 
 
                     End If
@@ -545,7 +545,7 @@ Partial Public Class ClsReport2
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPLimitDocumentRenewalDue", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPLimitDocumentRenewalDue", SpParam, False, 0, True)
 
 
                     End If
@@ -581,7 +581,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPAccountsInformationChange", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPAccountsInformationChange", SpParam, False, 0, True)
 
 
                     End If
@@ -702,7 +702,7 @@ Partial Public Class ClsReport2
                         SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPUNEXECUTE", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPUNEXECUTE", SpParam, False, 0, True)
 
                     End If
 
@@ -765,7 +765,7 @@ Partial Public Class ClsReport2
                         SpParam(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcHavingOverLimitTrn", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcHavingOverLimitTrn", SpParam, False, 0, True)
 
 
                     End If
@@ -859,7 +859,7 @@ Partial Public Class ClsReport2
                         SpParam(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPAllTypeOfCharges", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPAllTypeOfCharges", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -895,7 +895,7 @@ Partial Public Class ClsReport2
 
                         ' The SQL Server procedure name is longer than the Oracle one; keep both
                         ' in step.
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPSOCKSTMTNOTRECVWITHEMARKPERIOD", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPSOCKSTMTNOTRECVWITHEMARKPERIOD", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -932,7 +932,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPSecondOrJointNameAdded", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPSecondOrJointNameAdded", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -982,7 +982,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTEMPODDTEXP", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPTEMPODDTEXP", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1028,7 +1028,7 @@ Partial Public Class ClsReport2
                         SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPINSURANCEDUEDT", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPINSURANCEDUEDT", SpParam, False, 0, True)
 
 
                     End If
@@ -1065,7 +1065,7 @@ Partial Public Class ClsReport2
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPINSPDUEREVOFSTOCK", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPINSPDUEREVOFSTOCK", SpParam, False, 0, True)
 
 
                     End If
@@ -1101,7 +1101,7 @@ Partial Public Class ClsReport2
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTransactionInNpaAc", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPTransactionInNpaAc", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1135,7 +1135,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPCUSTLNKACHVNPA", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPCUSTLNKACHVNPA", SpParam, False, 0, True)
 
 
                     End If
@@ -1182,7 +1182,7 @@ Partial Public Class ClsReport2
                         SpParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPOtherBranchTransaction", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPOtherBranchTransaction", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1220,7 +1220,7 @@ Partial Public Class ClsReport2
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPTRNTIEUPBANKBRANCH", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPTRNTIEUPBANKBRANCH", SpParam, False, 0, True)
 
 
                     End If
@@ -1301,7 +1301,7 @@ Partial Public Class ClsReport2
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPRejectedTransactionList", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPRejectedTransactionList", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1334,7 +1334,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNEWCUSTOMEROPENED", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPNEWCUSTOMEROPENED", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1390,7 +1390,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNEWSIOPENED", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPNEWSIOPENED", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1432,7 +1432,7 @@ Partial Public Class ClsReport2
                         SpParam(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
                         SpParam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SpParam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPSignaturesPhotoNotRecevied", SpParam, False, 0, True)
+                        dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPSignaturesPhotoNotRecevied", SpParam, False, 0, True)
 
                     End If
                     If dssharetransactions.Rows.Count <= 0 Then
@@ -1468,7 +1468,7 @@ Partial Public Class ClsReport2
                             SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                             SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                            dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPVISAEXPIRYDT", SpParam, False, 0, True)
+                            dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPVISAEXPIRYDT", SpParam, False, 0, True)
                         End If
                         If dssharetransactions.Rows.Count <= 0 Then
                             GetExceptionalReport = Nothing
@@ -1506,7 +1506,7 @@ Partial Public Class ClsReport2
                             SpParam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                             SpParam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                            dssharetransactions = Me.OpenDataTableWithStoredProc("LANVOVEX_REPEXCPPASSPORTEXPIRYDT", SpParam, False, 0, True)
+                            dssharetransactions = Me.OpenDataTableWithStoredProc("VSTL_REPEXCPPASSPORTEXPIRYDT", SpParam, False, 0, True)
                         End If
                         If dssharetransactions.Rows.Count <= 0 Then
                             GetExceptionalReport = Nothing

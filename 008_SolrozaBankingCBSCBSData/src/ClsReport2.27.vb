@@ -125,7 +125,7 @@ Partial Public Class ClsReport2
                     SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
                     SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    dtbJointname = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubJointName", SqlParameters, False, 0, True)
+                    dtbJointname = OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcOpeningSubJointName", SqlParameters, False, 0, True)
                 End If
                 ' The array is cleared so the next fetch builds a fresh list with its own size.
                 SqlParameters = Nothing
@@ -205,7 +205,7 @@ Partial Public Class ClsReport2
                     SqlParameters(5) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
                     SqlParameters(6) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     SqlParameters(7) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    dtbNominee = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubNominees", SqlParameters, False, 0, True)
+                    dtbNominee = OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcOpeningSubNominees", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
                 If objCall.m_Report.Subreports.Count > 0 Then
@@ -238,7 +238,7 @@ Partial Public Class ClsReport2
                     SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
                     SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    dtbSignatories = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubSignatories", SqlParameters, False, 0, True)
+                    dtbSignatories = OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcOpeningSubSignatories", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
                 If objCall.m_Report.Subreports.Count > 0 Then
@@ -467,7 +467,7 @@ Partial Public Class ClsReport2
                         SqlParameters(3) = GetDBParameterWithoutCMD("@EnAcno", System.Data.DbType.Double, mEndAcNo, ParameterDirection.Input)
                         SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        dtbSuretyDetails = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningSubSuretyAccount", SqlParameters, False, 0, True)
+                        dtbSuretyDetails = OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcOpeningSubSuretyAccount", SqlParameters, False, 0, True)
                     End If
                     SqlParameters = Nothing
                     If objCall.m_Report.Subreports.Count > 0 Then
@@ -781,7 +781,7 @@ Partial Public Class ClsReport2
                     SqlParameters(3) = GetDBParameterWithoutCMD("@TemTable", System.Data.DbType.String, strSecondTable, ParameterDirection.Input)
                     SqlParameters(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     SqlParameters(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    dtbAllBranchData = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPNewAcOpeningMain", SqlParameters, False, 0, True)
+                    dtbAllBranchData = OpenDataTableWithStoredProc("VSTL_REPEXCPNewAcOpeningMain", SqlParameters, False, 0, True)
                 End If
                 SqlParameters = Nothing
                 ' When the main procedure returns no rows, the caller gets Nothing with blnData

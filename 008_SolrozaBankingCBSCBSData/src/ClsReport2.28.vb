@@ -81,7 +81,7 @@ Partial Public Class ClsReport2
                         ' read here.
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositNewOpenedScroll", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositNewOpenedScroll", para)
                         Erase para
 
                     End If
@@ -150,7 +150,7 @@ Partial Public Class ClsReport2
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositRenewal", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositRenewal", para)
                         Erase para
 
                     End If
@@ -192,7 +192,7 @@ Partial Public Class ClsReport2
                         para(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
                         para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositTrntoOverdue", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositTrntoOverdue", para)
                         Erase para
 
                     End If
@@ -221,7 +221,7 @@ Partial Public Class ClsReport2
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositExtendedScroll", para)
+                        mOpendepList = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositExtendedScroll", para)
                         Erase para
                     ElseIf DBType = DataBaseTypeEnum.ORACLE Then
                         Cmd = New OracleCommand
@@ -347,7 +347,7 @@ Partial Public Class ClsReport2
                         para(1) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(2) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositNewListofInstalmentDue", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositNewListofInstalmentDue", para)
                         Erase para
                     End If
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -401,7 +401,7 @@ Partial Public Class ClsReport2
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositClosed", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositClosed", para)
                     End If
 
                     Erase para
@@ -438,7 +438,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositConverted", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositConverted", para)
                         Erase para
                     End If
 
@@ -485,7 +485,7 @@ Partial Public Class ClsReport2
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositACCorrection", para)
+                        mOpendepList = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositACCorrection", para)
                         Erase para
 
                     End If
@@ -539,7 +539,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositReprintList", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositReprintList", para)
                         Erase para
                     End If
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -577,7 +577,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositOpenedbutnotPrint", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedbutnotPrint", para)
                         Erase para
                     End If
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -614,7 +614,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositOpenedFromSavingtoFixed", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositOpenedFromSavingtoFixed", para)
                         Erase para
                     End If
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -658,7 +658,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPLSTDEPPREMATURED", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPLSTDEPPREMATURED", para)
                     End If
 
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -707,7 +707,7 @@ Partial Public Class ClsReport2
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDEPOSITRELCUSTODY", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDEPOSITRELCUSTODY", para)
                     End If
 
 
@@ -769,7 +769,7 @@ Partial Public Class ClsReport2
                         para(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPLSTINTINCOMELEAKAGE", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPLSTINTINCOMELEAKAGE", para)
 
                     End If
 
@@ -816,7 +816,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDELETEDTRAN", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDELETEDTRAN", para)
                     End If
 
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -864,7 +864,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPDEPORELATEDSI", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDEPORELATEDSI", para)
                     End If
 
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -924,7 +924,7 @@ Partial Public Class ClsReport2
                         para(2) = GetDBParameterWithoutCMD("@TableName ", System.Data.DbType.String, mTableName, ParameterDirection.Input)
                         para(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         para(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendep = OpenDataTableWithStoredProc("VSTL_REPEXCPRECPTBOOKRECV", para)
+                        mOpendep = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPRECPTBOOKRECV", para)
                     End If
 
                     If Not mOpendep.Rows.Count > 0 Then GoTo err1
@@ -940,7 +940,7 @@ Partial Public Class ClsReport2
                         ReDim para(1)
                         para(0) = GetDBParameterWithoutCMD("@BranchCode", System.Data.DbType.Int32, mBranchCode, ParameterDirection.Input)
                         para(1) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        mOpendepList = OpenDataTableWithStoredProc("VSTL_REPEXCPRECPTBOOKRECVSUB", para)
+                        mOpendepList = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPRECPTBOOKRECVSUB", para)
                     End If
                     myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
 

@@ -488,7 +488,7 @@ Partial Public Class ClsReport2
                 sqlParameters(4) = GetDBParameterWithoutCMD("@ByteReportType", System.Data.DbType.Int32, m_RES.mByteReportType, ParameterDirection.Input)
                 sqlParameters(5) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                 sqlParameters(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                daTable = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDeletedTrnList", sqlParameters, False, 0, True)
+                daTable = OpenDataTableWithStoredProc("VSTL_REPEXCPDeletedTrnList", sqlParameters, False, 0, True)
             End If
 
             ' No rows means no report. blndata is set to False so that Finally disposes the loaded

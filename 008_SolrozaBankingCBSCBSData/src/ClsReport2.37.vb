@@ -49,7 +49,7 @@ Partial Public Class ClsReport2
                         sqlparam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
                         sqlparam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         sqlparam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        RecDt = OpenDataTableWithStoredProc("VSTL_REPEXCPCHEQUEBOOKISSUED", sqlparam, False, 0, True)
+                        RecDt = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPCHEQUEBOOKISSUED", sqlparam, False, 0, True)
                     End If
 
                     ' An empty result returns Nothing with blndata False. The Finally block then
@@ -88,7 +88,7 @@ Partial Public Class ClsReport2
                         sqlparam(1) = GetDBParameterWithoutCMD("@WorkingDate", System.Data.DbType.DateTime, mvrReportFor, ParameterDirection.Input)
                         sqlparam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                         sqlparam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                        RecDt = OpenDataTableWithStoredProc("VSTL_REPEXCPCHEQUEBOOKDELETED", sqlparam, False, 0, True)
+                        RecDt = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPCHEQUEBOOKDELETED", sqlparam, False, 0, True)
                     End If
                     If RecDt.Rows.Count <= 0 Then
                         blndata = False
@@ -184,7 +184,7 @@ Partial Public Class ClsReport2
                     ObjSql(1) = GetDBParameterWithoutCMD("@mvrReportFor", System.Data.DbType.DateTime, mExpDate, ParameterDirection.Input)
                     ObjSql(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     ObjSql(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    RecDt = OpenDataTableWithStoredProc("VSTL_REPEXCPDepositNoticetobeSent", ObjSql, False, 0, True)
+                    RecDt = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPDepositNoticetobeSent", ObjSql, False, 0, True)
                     ObjSql = Nothing
                 End If
                 ' With no rows, this jumps past the return and returns Nothing. blndata keeps
@@ -254,7 +254,7 @@ CleanUp:
                     objsql(2) = GetDBParameterWithoutCMD("@Status", System.Data.DbType.Int32, mLienNotingCancell, ParameterDirection.Input)
                     objsql(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     objsql(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                    dtSource = OpenDataTableWithStoredProc("VSTL_REPEXCPLIENNOTHING", objsql, False, 0, True)
+                    dtSource = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPLIENNOTHING", objsql, False, 0, True)
                 End If
                 ' An empty result returns Nothing with blndata False. The loaded report is not
                 ' disposed here.

@@ -202,7 +202,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                     sqlparam(3) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     sqlparam(4) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                    rs = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPMINBALNOTMANTNTWDT", sqlparam, False, 0, True)
+                    rs = OpenDataTableWithStoredProc("VSTL_REPEXCPMINBALNOTMANTNTWDT", sqlparam, False, 0, True)
                 End If
 
             Else
@@ -225,7 +225,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                     sqlparam(2) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                     sqlparam(3) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-                    rs = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPMINBALNOTMANTWDT", sqlparam, False, 0, True)
+                    rs = OpenDataTableWithStoredProc("VSTL_REPEXCPMINBALNOTMANTWDT", sqlparam, False, 0, True)
                 End If
 
             End If

@@ -196,7 +196,7 @@ Partial Public Class ClsReport2
 
 
                 sparam(6) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                dTable = OpenDataTableWithStoredProc("LANVOVEX_TransferBatchSumm", sparam, False, 0, True)
+                dTable = OpenDataTableWithStoredProc("VSTL_TransferBatchSumm", sparam, False, 0, True)
                 sparam = Nothing
             End If
 

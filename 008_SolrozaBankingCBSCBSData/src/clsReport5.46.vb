@@ -83,7 +83,7 @@ Partial Public Class clsReport5
 			ValArray(26) = GetDBParameterWithoutCMD("@eScrollId", System.Data.DbType.Double, eScrollId, ParameterDirection.Input)
 			ValArray(27) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
 
-			ds = OpenDataSetWithStoredProc("vstl_REPGetScrollBr", ValArray, 0)
+			ds = OpenDataSetWithStoredProc("lanvovex_REPGetScrollBr", ValArray, 0)
 			If IsNothing(ds) OrElse ds.Tables.Count = 0 Then
 				Return Nothing
 			End If

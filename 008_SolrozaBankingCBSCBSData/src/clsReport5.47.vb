@@ -121,7 +121,7 @@ Partial Public Class clsReport5
             dbParams0(25) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
             ' Result sets are read by position: table 0 is the detail rows, table 1 feeds the
             ' account summary and table 2 feeds the record-wise summary.
-            dsReports = OpenDataSetWithStoredProc("vstl_REPGetCreditClearing", dbParams0, 0)
+            dsReports = OpenDataSetWithStoredProc("lanvovex_REPGetCreditClearing", dbParams0, 0)
             ' An empty or missing dataset ends here with Nothing, before any report object is
             ' touched.
             If IsNothing(dsReports) OrElse dsReports.Tables.Count = 0 Then GetCreditClearing_SP = Nothing : Exit Function

@@ -128,7 +128,7 @@ Partial Public Class clsReport5
             SqlParams(27) = GetDBParameterWithoutCMD("@mDetail", System.Data.DbType.Int16, mDetail, ParameterDirection.Input)
             SqlParams(28) = GetDBParameterWithoutCMD("@pDayEB", System.Data.DbType.Int32, pDayEB, ParameterDirection.Input)
             SqlParams(29) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-            dsrd = OpenDataSetWithStoredProc("vstl_REPGetBankWiseClgScroll", SqlParams, 0)
+            dsrd = OpenDataSetWithStoredProc("lanvovex_REPGetBankWiseClgScroll", SqlParams, 0)
 
             ' A missing data set or an empty detail table returns Nothing instead of an empty
             ' report.

@@ -50,7 +50,7 @@ Partial Public Class dBranchDayEnd
                 ' VSTL_REPManagementDayEnd must keep this order: day end, balance sheet, P&L,
                 ' branch options, provision, suspense provision, loan risk, CL accounts, then
                 ' account detail.
-                dsMngDayEndData = OpenDataSetWithStoredProc("VSTL_REPManagementDayEnd", arrParams, 120)
+                dsMngDayEndData = OpenDataSetWithStoredProc("LANVOVEX_REPManagementDayEnd", arrParams, 120)
                 rsDayEnd = dsMngDayEndData.Tables(0)
                 rsBalSheet = dsMngDayEndData.Tables(1)
                 rsPL = dsMngDayEndData.Tables(2)
