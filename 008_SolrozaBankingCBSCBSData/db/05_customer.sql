@@ -876,3 +876,15 @@ GO
 -- One mobile provider for CellProvider1/2 and CustCellDetails.ProviderId.
 INSERT INTO CellProviderMaster (Code, Descr) VALUES (1, 'MOBILE PROVIDER')
 GO
+-- A customer's additional details (bCustAdditionalInfo; the new-customer exception report joins it).
+CREATE TABLE CustAdditionalInfo (
+  Code int NOT NULL PRIMARY KEY,
+  FatherName varchar(60), IBAN varchar(40), PlaceOfBrith varchar(40),
+  EmployerName varchar(60), EmployerPosition varchar(40), EmployerAdd1 varchar(60), EmployerAdd2 varchar(60),
+  EmployerAdd3 varchar(60), EmployerContactNo varchar(20), RelatedtoBankStaff smallint, StaffName varchar(60),
+  PanNoChangeTinNo varchar(30), PrniciplePlaceOfOper varchar(60), DocReceOfArticleifIncor smallint,
+  NatureOfBusiness varchar(60), OwnerOfBusiness varchar(60), OwnerShipType varchar(30), BoardResoluAuthoOpenOfAc smallint,
+  LetterofRefeNoofMini varchar(60), AuthoAgencyType varchar(30), AuthoAgencyDate datetime, AuthoAgencyNo varchar(30),
+  TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
+)
+GO

@@ -36,7 +36,7 @@ Public Class AccountJobTests
 
     Friend Shared Function NewCustomer(ByVal name As String) As Integer
         Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual, .CustomerType = 1,
             .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
