@@ -265,13 +265,9 @@ Partial Public Class bDailyTransactions
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0426")
             Else
 
-                vArr1 = Split(dtBalances.Rows.Count, "|")
-                For i = 0 To UBound(vArr1) - 1
-                    vArr2 = Split(vArr1(i), "^")
-                    ' CInt throws on a non-numeric deposit number, and the Catch below wraps the
-                    ' exception with this method's name.
-                    intDepositNumber = CInt(vArr2(0)) 'DepositNo
-                    intTrnAuto = Val(vArr2(4)) 'Trn_Auto
+                For Each vArr2 In dtBalances.Rows
+                    intDepositNumber = CInt(vArr2(0)) 'auto
+                    intTrnAuto = Val(vArr2(4)) 'branchcode
 
                     blnDelFromTrfBatch = True '(V2.0.0)
 
@@ -285,7 +281,7 @@ Partial Public Class bDailyTransactions
                         dclsDailyTrans = Nothing
                         Exit Function
                     End If
-                Next i
+                Next
 
                 blnDelFromTrfBatch = False '(V2.0.0)
 
