@@ -542,7 +542,7 @@ Partial Public Class dDailytransactions
     ''' <summary>
     ''' Posts pAmount to the account's balance the way the insert procedure does on passing:
     ''' credits (CrDr 1-3) add and debits (CrDr 4 and above) subtract, and a deletion
-    ''' (TransDeletion, UpdateDelete) turns the sign round. Base type 1 (GL/PL) moves GLPL and,
+    ''' moves nothing. Base type 1 (GL/PL) moves GLPL and,
     ''' away from branch 9999, BranchGLPL; base types 2-5 move AccountMaster.ClearBalance and the
     ''' account type's GL head; base type 6 (term deposits) moves only the GL head.
     ''' </summary>
@@ -579,13 +579,13 @@ Partial Public Class dDailytransactions
 
     ''' <summary>
     ''' The amount UpdateBalance adds to the balance: credits (CrDr 1-3) count plus and debits
-    ''' minus; a deletion turns the sign round. For example a debit of 100 gives -100, and the
-    ''' deletion of that debit gives +100.
+    ''' minus; a deletion gives 0 (only unpassed vouchers are deleted, and they moved no balance).
+    ''' For example a debit of 100 gives -100.
     ''' </summary>
     Public Shared Function SignedBalanceAmount(ByVal pCrDr As Short, ByVal pAmount As Decimal, ByVal pTrnProcessType As EnumClass.TransProcessEnum) As Decimal
         Dim amt As Decimal = pAmount
         If pCrDr > 3 Then amt = -amt
-        If pTrnProcessType = EnumClass.TransProcessEnum.Deletion Or pTrnProcessType = EnumClass.TransProcessEnum.Deletion Then amt = -amt
+        If pTrnProcessType = EnumClass.TransProcessEnum.Deletion Then amt = 0
         Return amt
     End Function
 
