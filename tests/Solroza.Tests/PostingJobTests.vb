@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J07 voucher posting and authorisation, run as the client runs it on the SQL Server stand-in with the
 ' database folder's starting data (branch 1 working on 14-Dec-2026, user admin at passing level 9):
-' transfer batches between two GL heads of type 1, entered, passed or rejected as a batch.
+' transfer batches between two GL heads of type 1, entered, passed, rejected or deleted as a batch.
 Public Class PostingJobTests
 
     Private Const DrHead As Double = 9999001000701
@@ -27,6 +27,9 @@ Public Class PostingJobTests
 
         Dim passed As Integer = EnterBatch(300D)
         Dim rejected As Integer = EnterBatch(45D)
+        ' A third batch is deleted unpassed: its shadow amounts go back.
+        Dim del As New bDailyTransactions
+        Assert.True(del.DeleteTransferBatch(1, EnterBatch(20D), WorkingDate, 0, 1, 3), del.ErrorStr)
         Dim dr1 As New bGLPL, cr1 As New bGLPL
         dr1.GetRecord(DrHead) : cr1.GetRecord(CrHead)
         Assert.Equal(dr0.ShadowDr + 345D, dr1.ShadowDr)
