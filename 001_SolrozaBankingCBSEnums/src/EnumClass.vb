@@ -3648,8 +3648,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum OffLineIndEnum
-        Yes
-        DuringDayOffLine
+        Yes = 1
+        DuringDayOffLine = 1
         oimOffLineNStatus
         TerminalReplica
         Online_DataEntry_PostDone
