@@ -4651,8 +4651,8 @@ Public Class EnumClass
         PartTrn
         OutWardSecond
         InWardFirst
-        CashDebit
-        TrCr
+        CashDebit = 4
+        TrCr = 24
         TrDr
         TransCredit
         OtherDebit
