@@ -8,6 +8,7 @@ Imports Solroza.Banking.CBS.Enums
 Public Class ChequeJobTests
 
     Private Const Series As String = "J10"
+    Private Const Head As Double = 9999001001001
 
     <Fact>
     Public Sub BooksGoFromHOStockToTheBranch()
@@ -68,8 +69,15 @@ Public Class ChequeJobTests
         Assert.Equal(New String("0"c, 25), book.PaidInd)
         Assert.True(book.IsValidChequeNumber(acno, start, 1, Series, False), book.ErrorStr)
 
-        ' Leaf 1 paid, leaf 2 stopped; a number outside the book is not found.
-        Assert.True(book.ChequeStatusMarking(2, acno, start, Series))
+        ' Leaf 1 paid by a transfer withdrawal that quotes it (J07: the account is funded from a GL head
+        ' first, each batch passed), leaf 2 stopped; a number outside the book is not found.
+        CreatePostingProcedures()
+        SetPassingLimit(9, 100000D)
+        OpenHead(Head, "J10 CHEQUE PAYMENTS")
+        Transfer(Head, acno, 1000D, 0)
+        Transfer(acno, Head, 400D, start)
+        Assert.True(book.GetRecordForTransaction(1, acno, start, Series))
+        Assert.Equal("1" & New String("0"c, 24), book.PaidInd)
         Assert.True(book.ChequeStatusMarking(1, acno, start + 1, Series))
         Dim check As New bChequeBook
         Assert.False(check.IsValidChequeNumber(acno, start, 1, Series, False))
@@ -80,6 +88,24 @@ Public Class ChequeJobTests
         check = New bChequeBook
         Assert.False(check.IsValidChequeNumber(acno, start + 25, 1, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0148") & "|", check.ErrorStr)
+    End Sub
+
+    ' A transfer batch Dr drAcno / Cr crAcno, passed; the debit quotes leaf chq of the series when given.
+    Private Shared Sub Transfer(ByVal drAcno As Double, ByVal crAcno As Double, ByVal amount As Decimal, ByVal chq As Integer)
+        Dim dr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
+            .AcNo = drAcno, .CrDr = EnumClass.TransactionNatureEnum.TransferDebit, .Amount = amount, .TrnType = 3,
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher,
+            .ChequeNumber = chq, .ChequeAlpha = If(chq = 0, "", Series), .ChequeDate = #12/14/2026#,
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3}
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
+            .AcNo = crAcno, .CrDr = EnumClass.TransactionNatureEnum.Credit, .Amount = amount, .TrnType = 3,
+            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher,
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3,
+            .ScrollID = dr.ScrollID, .TDBatchNumber = dr.TDBatchNumber}
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
     End Sub
 
     ' Savings accounts (type 10) get the cheque book facility.
@@ -102,9 +128,11 @@ Public Class ChequeJobTests
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, 10)
         ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR") : ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
