@@ -3648,8 +3648,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum OffLineIndEnum
-        Yes
-        DuringDayOffLine
+        Yes = 1
+        DuringDayOffLine = 1
         oimOffLineNStatus
         TerminalReplica
         Online_DataEntry_PostDone
@@ -4651,8 +4651,8 @@ Public Class EnumClass
         PartTrn
         OutWardSecond
         InWardFirst
-        CashDebit
-        TrCr
+        CashDebit = 4
+        TrCr = 24
         TrDr
         TransCredit
         OtherDebit
