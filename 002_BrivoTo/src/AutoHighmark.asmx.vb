@@ -297,6 +297,8 @@ Public Class Service1
                             WriteLog(ldBusi.ErrorStr)
                             Exit Try
                         End If
+                        ' The file's batch is the one the first leg of the pair is given.
+                        rpTDBatchNo = .TDBatchNumber
                         .Amount = lAmount
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                         .Particulars = "RTGS : Batch " & ldtLoanIn.Rows(0).Item("FileBatchId")
@@ -473,7 +475,6 @@ Skip:
                     oData.executeQueryNew(lSqlQry, False, 180)
                 End With
             Next
-            rpTDBatchNo = lTDBatchNo
             Return True
         Catch ex As Exception
             WriteLog("Err in sSaveDailyTrn : " & ex.Message)
