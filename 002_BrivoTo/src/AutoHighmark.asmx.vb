@@ -37,6 +37,16 @@ Public Class Service1
         Return "Hello World"
     End Function
     ''' <summary>
+    ''' Posts the unposted inward RTGS/NEFT rows of one file (sSaveDailyTrn) on the working date of
+    ''' the RTGS branch and counts the call; refused (False) while WSLocked(1) reports locked.
+    ''' </summary>
+    <WebMethod()> _
+    Public Function PostInwardFile(ByVal pFileID As Integer, ByRef rpTDBatchNo As Double) As Boolean
+        If WSLocked(1) Then Return False
+        PostInwardFile = sSaveDailyTrn(pFileID, CDate(oData.GetWorkingDate(Val(ConfigurationManager.AppSettings("RTGSBranchCode")))), rpTDBatchNo)
+        WSLocked(2)
+    End Function
+    ''' <summary>
     ''' Appends one timestamped line per call to Log\Log_ddMMyy.txt under the service folder,
     ''' creating the folder when needed. Every error is swallowed, so a failed log write never
     ''' interrupts posting.

@@ -173,3 +173,75 @@ CREATE TABLE RTGSNEFTMsgLog (
   Message text
 )
 GO
+
+-- Inward RTGS/NEFT rows of an imported file, as the web service (Service1.sSaveDailyTrn) and the upload
+-- report read them: unposted rows (VoucherPosted 0) of a FileID are posted to UpdAcNo and flagged.
+IF OBJECT_ID('RTGSNEFTInTrn') IS NULL
+CREATE TABLE RTGSNEFTInTrn (
+  Auto int IDENTITY(1,1) PRIMARY KEY,
+  FileID int,
+  FileBatchId varchar(30),
+  TrnRefNo varchar(30),
+  Acno varchar(35),
+  UpdAcNo numeric(18,0),
+  Name varchar(100),
+  Amount money,
+  SenderIFSC varchar(11),
+  SenderName varchar(100),
+  SenderDate datetime,
+  SettlementDate datetime,
+  TrnDate datetime,
+  VoucherPosted smallint DEFAULT 0,
+  TDBatchNumber int
+)
+GO
+
+-- An account's holders of power of attorney, loan references and sureties, read with the whole account
+-- (bAccounts.GetRecordAll, as the web service loads a loan account before splitting an inward credit).
+IF OBJECT_ID('PowerOfAttorney') IS NULL
+CREATE TABLE PowerOfAttorney (
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Name varchar(100),
+  Limit money,
+  Designation varchar(50),
+  ExpiryDate datetime,
+  EffectiveDate datetime,
+  Status smallint,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO
+IF OBJECT_ID('LoanReference') IS NULL
+CREATE TABLE LoanReference (
+  Auto int NOT NULL PRIMARY KEY,
+  AcNo numeric(18,0),
+  RefName varchar(100),
+  BranchCode int,
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  City varchar(50),
+  Pin varchar(10),
+  Phone varchar(20),
+  Fax varchar(20),
+  Status smallint
+)
+GO
+IF OBJECT_ID('SuretyMaster') IS NULL
+CREATE TABLE SuretyMaster (
+  Auto int NOT NULL PRIMARY KEY,
+  CustNo int,
+  Amount money
+)
+GO
+IF OBJECT_ID('SuretyAccount') IS NULL
+CREATE TABLE SuretyAccount (
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  SuretyCode int,
+  Status smallint,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO

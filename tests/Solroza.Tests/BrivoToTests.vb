@@ -1,7 +1,11 @@
+Imports System.Data
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
 
 ' The web service in its ASP.NET host, started the way the README starts it, on this machine's loopback.
 Public Class BrivoToTests
@@ -14,9 +18,8 @@ Public Class BrivoToTests
         Return p
     End Function
 
-    <Fact>
-    Public Sub HelloWorldIsAnsweredThroughTheHost()
-        Dim sScript As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_BrivoTo", "serve.sh"))
+    ' Starts serve.sh beside the site folder, waits for the WSDL and hands the service's address to the call.
+    Private Shared Sub Serve(ByVal sScript As String, ByVal pCall As Action(Of WebClient, String, String))
         Dim iPort As Integer = FreePort()
         Using host As Process = Process.Start(New ProcessStartInfo("bash", $"""{sScript}"" {iPort}") With {.UseShellExecute = False})
             Try
@@ -32,8 +35,7 @@ Public Class BrivoToTests
                             Threading.Thread.Sleep(1000)
                         End Try
                     Next
-                    Assert.Contains("HelloWorld", sWsdl)
-                    Assert.Contains(">Hello World<", wc.DownloadString(sBase & "/HelloWorld"))
+                    pCall(wc, sBase, sWsdl)
                 End Using
             Finally
                 Process.Start("kill", "-TERM " & host.Id).WaitForExit()
@@ -41,5 +43,133 @@ Public Class BrivoToTests
             End Try
         End Using
     End Sub
+
+    Private Shared ReadOnly Site As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_BrivoTo"))
+
+    <Fact>
+    Public Sub HelloWorldIsAnsweredThroughTheHost()
+        Serve(Path.Combine(Site, "serve.sh"), Sub(wc, sBase, sWsdl)
+                                                  Assert.Contains("HelloWorld", sWsdl)
+                                                  Assert.Contains(">Hello World<", wc.DownloadString(sBase & "/HelloWorld"))
+                                              End Sub)
+    End Sub
+
+    ' Issue 28: an inward RTGS/NEFT file of two rows, one to an SB account and one to a loan account, posted
+    ' through the web method in the host (both legs of each row, rows flagged); a second call finds nothing.
+    ' The host runs from a copy of the site with the client's connection file and the RTGS settings.
+    Private Const FileID As Integer = 2801
+    Private Const InHead As Double = 9999001002801
+    Private Const PoolHead As Double = 9999001002802
+    ' The code reads an account's branch and type from a 13-digit number (gBranchCode, gBaseType): the
+    ' file is posted at the four-digit branch of the remittance tests.
+    Private Const Br As Integer = 1013
+    ' Kept in the client's application domain between its two scenarios.
+    Private Shared sUtr As String
+    Private Shared dblSb, dblLoan As Double
+
+    <Fact>
+    Public Sub AnInwardFileIsPostedThroughTheHostOnce()
+        Client.Run(AddressOf InwardFileScenario)
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), "brivoto" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(Path.Combine(Site, "src"), Path.Combine(sDir, "src"))
+        File.Copy(Path.Combine(Site, "serve.sh"), Path.Combine(sDir, "serve.sh"))
+        Dim sConn As String = Path.Combine(sDir, "src", "cbsdbconn.txt")
+        File.WriteAllBytes(sConn, Text.Encoding.Unicode.GetBytes("Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";database=cbs;User ID=cbsuser;Password= cbs#2026;Pooling=True;Max Pool Size=200;Application Name=iCBSNET"))
+        Call New Solroza.General.clsFunctions().EncryptFile(sConn)
+        Dim config As XDocument = XDocument.Load(Path.Combine(sDir, "src", "Web.config"))
+        config.Root.Element("appSettings").Add(<add key="RTGSBranchCode" value=<%= Br %>/>, <add key="RTGSPoolAc" value=<%= PoolHead %>/>)
+        config.Save(Path.Combine(sDir, "src", "Web.config"))
+        Dim post = Function(wc As WebClient, sBase As String) As XElement
+                       wc.Headers("Content-Type") = "text/xml; charset=utf-8"
+                       wc.Headers("SOAPAction") = """http://tempuri.org/PostInwardFile"""
+                       Dim sBody As String = wc.UploadString(sBase, "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><PostInwardFile xmlns=""http://tempuri.org/""><pFileID>" & FileID & "</pFileID><rpTDBatchNo>0</rpTDBatchNo></PostInwardFile></soap:Body></soap:Envelope>")
+                       Return XElement.Parse(sBody).Descendants("{http://tempuri.org/}PostInwardFileResponse").Single()
+                   End Function
+        Try
+            Serve(Path.Combine(sDir, "serve.sh"), Sub(wc, sBase, sWsdl)
+                                                      Dim first As XElement = post(wc, sBase)
+                                                      Assert.Equal("true", first.Element("{http://tempuri.org/}PostInwardFileResult").Value)
+                                                      ' The file's batch, for the client to read its pair of legs (Cr inward head, Dr pool head).
+                                                      Environment.SetEnvironmentVariable("BRIVOTO_BATCH", first.Element("{http://tempuri.org/}rpTDBatchNo").Value)
+                                                      Assert.Equal("false", post(wc, sBase).Element("{http://tempuri.org/}PostInwardFileResult").Value)
+                                                  End Sub)
+        Finally
+            Directory.Delete(sDir, True)
+        End Try
+        Client.Run(AddressOf PostedScenario)
+    End Sub
+
+    Private Class Db
+        Inherits DataCommon
+        Public Function Table(ByVal sql As String) As DataTable
+            Return OpenDataTable(sql, "RTGSNEFTInTrn")
+        End Function
+        Public Sub Save(ByVal dt As DataTable)
+            UpdateDataTable(dt)
+        End Sub
+    End Class
+
+    ' The heads, the incoming GL in the currency, an SB and a loan account, and the file's two rows (as the
+    ' missing import screen enters them: no class of the library writes RTGSNEFTInTrn).
+    Private Shared Sub InwardFileScenario()
+        CreatePostingProcedures()
+        RemittanceJobTests.CopyBranch(Br, "J13 BRANCH", "J13")
+        OpenHead(InHead, "RTGS INWARD", Br)
+        OpenHead(PoolHead, "RTGS POOL", Br)
+        Dim inr As New bCurrency
+        Assert.True(inr.GetRecord("INR"))
+        If inr.RTGSInAcNo <> CLng(InHead) Then
+            inr.RTGSInAcNo = CLng(InHead)
+            Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        dblSb = OpenAccount("NEHA JOSHI", 10)
+        dblLoan = OpenAccount("NEHA JOSHI", 50)
+        sUtr = "UTR" & Now.ToString("HHmmssfff")
+        Dim db As New Db
+        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0")
+        For Each ac As Double In {dblSb, dblLoan}
+            Dim r As DataRow = dt.NewRow()
+            r("FileID") = FileID : r("FileBatchId") = "B" & FileID : r("TrnRefNo") = sUtr & If(ac = dblSb, "S", "L")
+            r("Acno") = ac.ToString() : r("UpdAcNo") = ac : r("Name") = "NEHA JOSHI" : r("Amount") = 1500D
+            r("SenderIFSC") = "J14B0000001" : r("SenderName") = "KIRAN TRADERS" : r("VoucherPosted") = 0
+            dt.Rows.Add(r)
+        Next
+        db.Save(dt)
+    End Sub
+
+    ' The file's pair in the batch the call gave; each row flagged with its batch, and its two legs: Dr the
+    ' account, Cr the pool head.
+    Private Shared Sub PostedScenario()
+        Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo")
+        Assert.Equal({InHead, PoolHead}, pair.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
+        Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'")
+        Assert.Equal(2, rows.Rows.Count)
+        For Each r As DataRow In rows.Rows
+            Assert.Equal(1, CInt(r("VoucherPosted")))
+            Dim legs As DataTable = New Db().Table("SELECT AcNo, CrDr, Amount FROM DailyTransactions WHERE TDBatchNumber = " & r("TDBatchNumber") & " AND Particulars LIKE '%UTR " & r("TrnRefNo") & "'")
+            Assert.Equal(2, legs.Rows.Count)
+            Assert.Equal(CDbl(r("UpdAcNo")), CDbl(legs.Select("AcNo <> " & PoolHead)(0)("AcNo")))
+        Next
+    End Sub
+
+    ' An authorised customer with an account of the type at the branch, as the account opening screen saves it.
+    Private Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = Br, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(Br, acType)
+        ac.AcNo = If(last = 0, Br * 1000000000L + acType * 1000000L + 1, last + 1)
+        ac.BranchCode = Br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Return ac.AcNo
+    End Function
 
 End Class

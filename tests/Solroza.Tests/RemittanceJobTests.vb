@@ -167,7 +167,7 @@ Public Class RemittanceJobTests
 
     ' An authorised customer with a passed SB account (type 10) of branch 1.
     ' A branch entered once as a copy of branch 1 (the head office is branch 9999: the code reads branch 0 as 9999).
-    Private Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
+    Friend Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
         Dim b As New bBranchMaster
         If b.GetRecord(code) Then Return
         Assert.True(b.GetRecord(1))
