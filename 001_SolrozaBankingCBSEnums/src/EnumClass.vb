@@ -1105,8 +1105,8 @@ Public Class EnumClass
         IS_PO
         IS_LD
         RE_b_TT_L
-        Paid
-        Instruction_Not_Found
+        Paid = 1
+        Instruction_Not_Found = 4
         Remitted
         Payment_Stopped
         Revalidated
