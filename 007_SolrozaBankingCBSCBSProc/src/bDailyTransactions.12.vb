@@ -201,6 +201,7 @@ Partial Public Class bDailyTransactions
                     .Commission = RemitDetails.Commission
                     .RemmitterName = RemitDetails.RemmiterName
                     .AccountParticular = RemitDetails.BCRemarks
+                    .InstrumentNumber = RemitDetails.InstrumentNumber
                     ' A new pay order starts unpaid, with Status 0, and unprinted.
                     .Status = 0
                     .PrintedStatus = 0
