@@ -245,3 +245,42 @@ CREATE TABLE SuretyAccount (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+
+-- Pay orders, one row per pay order voucher (bDailyTransactions writes it when the voucher is passed, keyed
+-- on the voucher's Auto of its branch and date; dPayOrderTransactions reads by instrument number).
+CREATE TABLE PayOrderTransactions (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  DebitAcno numeric(18,0),
+  AlphaSeries varchar(6),
+  InstrumentNumber int,
+  AccountParticular varchar(100),
+  Favouring varchar(100),
+  Amount money,
+  Commission money,
+  CrossingMarking smallint,
+  Operator int,
+  Supervisor int,
+  PaymentDate datetime,
+  Status smallint,
+  DuplicateAlpha varchar(6),
+  DuplicateInstNo int,
+  DuplicateDate datetime,
+  ProtectionNumber int,
+  InstrumentFrom numeric(18,0),
+  RemmitterName varchar(100),
+  CrDr smallint,
+  AuthoSign1 int,
+  AuthoSign2 int,
+  PrintedStatus smallint,
+  PaidOperator int,
+  PaidSupervisor int,
+  PaidByBranch int,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(15,6),
+  CurrencyAmount money,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

@@ -11,6 +11,7 @@ Public Class RemittanceJobTests
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const DDHead As Double = 9999001001301
     Private Const FundHead As Double = 9999001001302
+    Private Const POHead As Double = 9999001001303
     Private Const Series As String = "J13"
     ' The code reads an account's branch from the top of a 13-digit number (gBranchCode), so the drafts
     ' are issued at a branch of four digits, entered once as a copy of branch 1.
@@ -28,7 +29,7 @@ Public Class RemittanceJobTests
         SetPassingLimit(9, 100000D, Br)
         OpenHead(DDHead, "J13 DRAFTS PAYABLE", Br)
         OpenHead(FundHead, "J13 FUNDING", Br)
-        DraftParameters()
+        RemitParameters(EnumClass.RemittanceParam.DDByBranch, DDHead, "J13 DEMAND DRAFTS", "DD")
         Dim first As Integer = DraftStock()
 
         FirstEntryByTransfer()
@@ -78,15 +79,62 @@ Public Class RemittanceJobTests
         Assert.False(New bDDPaid().GetRecordForDDNo(Br, Series, first + 1))
     End Sub
 
-    ' The DD payable head under the demand draft parameters of head office and of branch 1, entered once.
-    Private Shared Sub DraftParameters()
-        If Not New bRemitParameters().GetRecord(0, EnumClass.RemittanceParam.DDByBranch, DDHead) Then
-            Dim p As New bRemitParameters With {.RemitType = EnumClass.RemittanceParam.DDByBranch, .AccountCode = DDHead,
-                .Description = "J13 DEMAND DRAFTS", .SUBTRCODE = "DD"}
+    <Fact>
+    Public Sub PayOrdersAreIssuedFromAnSbAccountAndOneIsPaid()
+        Client.Run(AddressOf PayOrderScenario)
+    End Sub
+
+    ' Two pay orders issued from an SB account by transfer and passed (the code writes each one's row then);
+    ' the first paid, and its payment asked again refused with the code's message.
+    Private Shared Sub PayOrderScenario()
+        CreatePostingProcedures()
+        CopyBranch(Br, "J13 BRANCH", "J13")
+        SetPassingLimit(9, 100000D, Br)
+        OpenHead(POHead, "J13 PAY ORDERS PAYABLE", Br)
+        OpenHead(FundHead, "J13 FUNDING", Br)
+        RemitParameters(EnumClass.RemittanceParam.POByBranch, POHead, "J13 PAY ORDERS", "PO")
+        FirstEntryByTransfer()
+        Dim sb As Double = OpenSb("RAJ MEHTA")
+        Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 10000D, Nothing), Br), fund.ErrorStr)
+        ' Numbers after those of earlier runs.
+        Dim first As Integer = New dPayOrderTransactions().GetRecord(0, Nothing, 0, "select * from payordertransactions where acno = " & POHead).Rows.Count + 1
+        For i As Integer = 0 To 1
+            Dim po As New bTrnRemitDetails With {.InstrumentAlpha = Series, .InstrumentNumber = first + i, .Favouring = "SUNIL STORES",
+                .RemmiterName = "RAJ MEHTA", .RemBranchCode = Br}
+            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(sb, POHead, 2500D, po), Br), autho.ErrorStr)
+        Next
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(5000D, ac.AccountMaster.ClearBalance)
+
+        Dim paid As New bPayOrderTransactions
+        Assert.True(paid.GetRecordForTrans(Br, POHead, WorkingDate, first))
+        Assert.Equal("SUNIL STORES", paid.Favouring)
+        Dim msg As String = ""
+        Assert.True(paid.IsValidInstrument(msg), msg)
+        paid.Status = EnumClass.BCPOStatusEnum.Paid : paid.PaymentDate = WorkingDate : paid.PaidByBranch = Br : paid.PaidOperator = 1
+        Assert.True(paid.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim again As New bPayOrderTransactions
+        Assert.True(again.GetRecordForTrans(Br, POHead, WorkingDate, first))
+        Assert.False(again.IsValidInstrument(msg))
+        Assert.Equal(String.Format(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1244"), again.PaymentDate), msg)
+        Dim second As New bPayOrderTransactions
+        Assert.True(second.GetRecordForTrans(Br, POHead, WorkingDate, first + 1))
+        Assert.Equal(2500D, second.Amount)
+        Assert.True(second.IsValidInstrument(msg), msg)
+    End Sub
+
+    ' The payable head under the head office and branch parameters of its remittance type, entered once; the
+    ' branch issues drafts and pay orders.
+    Private Shared Sub RemitParameters(ByVal type As EnumClass.RemittanceParam, ByVal head As Double, ByVal name As String, ByVal code As String)
+        If Not New bRemitParameters().GetRecord(0, type, head) Then
+            Dim p As New bRemitParameters With {.RemitType = type, .AccountCode = head, .Description = name, .SUBTRCODE = code}
             Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), p.ErrorStr)
         End If
-        If Not New bRemitBrParameters().GetRecord(Br, EnumClass.RemittanceParam.DDByBranch, DDHead) Then
-            Dim bp As New bRemitParameters With {.RemitType = EnumClass.RemittanceParam.DDByBranch, .AccountCode = DDHead}
+        If Not New bRemitBrParameters().GetRecord(Br, type, head) Then
+            Dim bp As New bRemitParameters With {.RemitType = type, .AccountCode = head}
             With bp.RemitBrParam
                 .BranchCode = Br : .InstrumentAlpha = Series : .MinIssueAmount = 1 : .MaxIssueAmount = 100000D
                 .MaxAmountCashIssue = 50000D : .MaxAmountCashWithdraw = 50000D : .CommencementDate = WorkingDate
@@ -95,8 +143,8 @@ Public Class RemittanceJobTests
         End If
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(Br))
-        If branch.CanIssueDD = 0 Then
-            branch.CanIssueDD = 1
+        If branch.CanIssueDD = 0 OrElse branch.CanIssuePO = 0 Then
+            branch.CanIssueDD = 1 : branch.CanIssuePO = 1
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
     End Sub
@@ -128,7 +176,8 @@ Public Class RemittanceJobTests
             .RemmiterName = "ASHA RAO", .RemBranchCode = 1, .ModuleType = EnumClass.ModuleTypesEnum.DemandDraft}
     End Function
 
-    ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher.
+    ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher, other
+    ' remittance details a pay order.
     Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails) As Integer
         Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
         Assert.True(dr.IsValid(), dr.ErrorStr)
@@ -136,7 +185,7 @@ Public Class RemittanceJobTests
         Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
         If dd IsNot Nothing Then
             ' The draft's details are saved with the voucher at data entry.
-            cr.VoucherType = EnumClass.VoucherTypesEnum.DemandDraft
+            cr.VoucherType = If(dd.ModuleType = EnumClass.ModuleTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PayOrder)
             cr.TrnProcessType = EnumClass.TransProcessEnum.DataEntry
             cr.RemitDetails = dd
         End If
