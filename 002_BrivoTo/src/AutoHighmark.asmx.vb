@@ -37,6 +37,16 @@ Public Class Service1
         Return "Hello World"
     End Function
     ''' <summary>
+    ''' Posts the unposted inward RTGS/NEFT rows of one file (sSaveDailyTrn) on the working date of
+    ''' the RTGS branch and counts the call; refused (False) while WSLocked(1) reports locked.
+    ''' </summary>
+    <WebMethod()> _
+    Public Function PostInwardFile(ByVal pFileID As Integer, ByRef rpTDBatchNo As Double) As Boolean
+        If WSLocked(1) Then Return False
+        PostInwardFile = sSaveDailyTrn(pFileID, CDate(oData.GetWorkingDate(Val(ConfigurationManager.AppSettings("RTGSBranchCode")))), rpTDBatchNo)
+        WSLocked(2)
+    End Function
+    ''' <summary>
     ''' Appends one timestamped line per call to Log\Log_ddMMyy.txt under the service folder,
     ''' creating the folder when needed. Every error is swallowed, so a failed log write never
     ''' interrupts posting.
@@ -297,6 +307,8 @@ Public Class Service1
                             WriteLog(ldBusi.ErrorStr)
                             Exit Try
                         End If
+                        ' The file's batch is the one the first leg of the pair is given.
+                        rpTDBatchNo = .TDBatchNumber
                         .Amount = lAmount
                         .CrDr = Enums.EnumClass.TransactionNatureEnum.Debit
                         .Particulars = "RTGS : Batch " & ldtLoanIn.Rows(0).Item("FileBatchId")
@@ -473,7 +485,6 @@ Skip:
                     oData.executeQueryNew(lSqlQry, False, 180)
                 End With
             Next
-            rpTDBatchNo = lTDBatchNo
             Return True
         Catch ex As Exception
             WriteLog("Err in sSaveDailyTrn : " & ex.Message)
