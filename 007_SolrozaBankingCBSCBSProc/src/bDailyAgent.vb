@@ -446,7 +446,7 @@ Public Class bDailyAgent
                 Exit Function
             End If
 
-            If lclsDailyDepositTransaction.GetPendingEntriesOfComm(Code, BranchCode).Rows.Count <> 0 Then
+            If lclsDailyDepositTransaction.GetPendingEntriesOfComm(Code, BranchCode) IsNot Nothing Then
                 'Code is already used in some tranaction..
             End If
 
