@@ -83,3 +83,22 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount, CalculateMaturityAmount) VALUES
   (20, 'INR', 0, 'FIXED DEPOSIT', 'FD', 'F', 'M', 1, 120, 1000, 10000000, 100, 1)
 GO
+
+-- FD receipt stock: one row a series of receipt numbers (Auto numbered by dFDStock.InsertUpdateRecord).
+CREATE TABLE FDStock (
+  Auto int NOT NULL,
+  SchemeAlpha varchar(10),
+  Series varchar(10),
+  StartingNo int,
+  EndingNo int,
+  Authorised tinyint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  EntryDate datetime,
+  AuthoDate datetime,
+  SeriesOver tinyint,
+  SchemeCode smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -5,7 +5,8 @@ Imports Solroza.Banking.CBS.Enums
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
-' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back.
+' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
+' a series of FD receipts taken into stock and passed.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -74,6 +75,29 @@ Public Class DepositJobTests
             Assert.False(back.IsValidForInterestPayment(0))
             Assert.Equal(back.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0526") & "|", back.ErrorStr)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub FDReceiptStockIsTakenInAndPassed()
+        Client.Run(AddressOf StockScenario)
+    End Sub
+
+    ' A series of 100 FD receipts (after those of earlier runs) entered and passed by the checker; a
+    ' range not starting on a number ending in 1 is refused by the code's check.
+    Private Shared Sub StockScenario()
+        DailyDepositJobTests.OpenBranch() ' the passing is dated by head office (9999)
+        Dim start As Integer = New dFDStock().GetRecord(0, "select * from fdstock where series='J16'").Rows.Count * 100 + 1
+        Dim bad As New bFDStock With {.Series = "J16", .StartingNo = start + 1, .EndingNo = start + 99, .Operator_Renamed = 1}
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0458") & "|", bad.ErrorStr)
+        Dim stock As New bFDStock With {.Series = "J16", .StartingNo = start, .EndingNo = start + 99, .Operator_Renamed = 1, .SchemeCode = 20}
+        Assert.True(stock.IsValid(), stock.ErrorStr)
+        Assert.True(stock.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
+        Assert.True(stock.GetRecordBySeries_No("J16", start))
+        Assert.True(New bFDStock().PassReject(stock.Auto_Renamed, Checker(), EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.True(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 100))
     End Sub
 
     Private Shared Function NewCustomer(ByVal name As String) As Integer
