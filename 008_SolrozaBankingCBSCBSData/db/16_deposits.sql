@@ -102,3 +102,10 @@ CREATE TABLE FDStock (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Starting row: the recurring deposit account type 25 (deposits, base type 6 as the code compares deposit
+-- accounts with it; scheme nature R: standing instructions and instalments read it), 6 to 120 instalments.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, SchemeNature, DepositPeriodUnit, MinimumPeriod, MaximumPeriod,
+  MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
+  (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
+GO

@@ -104,7 +104,7 @@ Public Class DailyDepositJobTests
         Assert.Equal(149500D, back.AvailableDeposit)
     End Sub
 
-    Private Shared Function NewCustomer(ByVal name As String) As Integer
+    Friend Shared Function NewCustomer(ByVal name As String) As Integer
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
             .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}

@@ -1,0 +1,92 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
+
+' J15 standing instructions and sweeps, run as the client runs them on the SQL Server stand-in with the
+' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
+' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered
+' and passed by the checker; a sweep from one SB account into another entered, passed and found valid for
+' the working date (their execution waits on placeholder enum values: see the report).
+Public Class StandingInstructionJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const Br As Integer = DailyDepositJobTests.Br
+
+    <Fact>
+    Public Sub MonthlyInstructionsFromSBToRDAreEnteredAndPassed()
+        Client.Run(AddressOf InstructionScenario)
+    End Sub
+
+    Private Shared Sub InstructionScenario()
+        DailyDepositJobTests.OpenBranch()
+        Dim cust As Integer = DailyDepositJobTests.NewCustomer("LATA NAIR")
+        ' An instruction without its expiry date is refused by the code's check.
+        Dim bad As SI = NewSI(DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), OpenRD(cust))
+        bad.ExpiryDate = Nothing
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1344") & "|", bad.ErrorStr)
+        For i As Integer = 1 To 2
+            Dim si As SI = NewSI(DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), OpenRD(cust))
+            Assert.True(si.IsValid(), si.ErrorStr)
+            Assert.True(si.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim code As Integer = si.Code
+            Assert.NotEqual(0, code)
+            Dim pass As New SI With {.Code = code, .Supervisor = Checker()}
+            Assert.True(pass.Pass(Br, EnumClass.AuthoIDEnum.StandingInstructionAdd), pass.ErrorStr)
+            Dim back As New SI
+            Assert.True(back.GetRecord(code))
+            Assert.Equal(1S, back.Authorised)
+            Assert.Equal(100D, back.Amount)
+            Assert.Equal(WorkingDate, CDate(back.NextMaturityDate))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ASweepBetweenTwoAccountsIsPassedAndValidForTheDay()
+        Client.Run(AddressOf SweepScenario)
+    End Sub
+
+    Private Shared Sub SweepScenario()
+        DailyDepositJobTests.OpenBranch()
+        Dim cust As Integer = DailyDepositJobTests.NewCustomer("ANIL JOSHI")
+        Dim source As Double = DailyDepositJobTests.OpenAccount(cust, "ANIL JOSHI", 10)
+        Dim dest As Double = DailyDepositJobTests.OpenAccount(cust, "ANIL JOSHI", 10)
+        ' A sweep without its source account is refused by the code's check. (Its account checks refuse an
+        ' SB source too: they compare the base type with EnumClass.BaseType.Passbook, a placeholder value 2.)
+        Dim bad As New bFundsSweeping With {.BranchCode = Br, .DestinationAcno = dest, .MaxAmtForTrf = 5000D,
+            .EffectiveFrom = WorkingDate, .ValidUpto = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0690") & "|", bad.ErrorStr)
+        Dim sweep As New bFundsSweeping With {.BranchCode = Br, .SourceAcno = source, .DestinationAcno = dest, .DestMinBal = 1000D,
+            .MaxAmtForTrf = 5000D, .InMultipleOf = 100D, .EffectiveFrom = WorkingDate, .ValidUpto = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(sweep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim auto As Integer = CInt(sweep.GetList(source).Rows(0)("Auto"))
+        Assert.Equal(0, sweep.GetValidListForTrf(dest, WorkingDate).Rows.Count)
+        Assert.True(New bFundsSweeping().PassReject(EnumClass.TransactionPassRejectEnum.Pass, auto, Checker()))
+        Dim valid As DataTable = New bFundsSweeping().GetValidListForTrf(dest, WorkingDate)
+        Assert.Equal(1, valid.Rows.Count)
+        Assert.Equal(source, CDbl(valid.Rows(0)("Acno")))
+        Assert.Equal(5000D, CDec(valid.Rows(0)("MaxAmtForTrf")))
+        ' A second sweep between the same two accounts is refused.
+        Assert.True(New bFundsSweeping().SweepInstrExists(source, dest))
+    End Sub
+
+    ' A monthly instruction of 100 from the SB account to the RD's deposit 1, due on the working date.
+    Private Shared Function NewSI(ByVal sb As Double, ByVal rd As Double) As SI
+        Return New SI With {.BranchCode = Br, .DebitAcno = sb, .CreditAcno = rd, .CreditTO = 1, .DepositNumber = 1,
+            .FixedVariable = EnumClass.eSIAmountInstructions.eAmount, .Amount = 100D, .Period = 30, .NextMaturityDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1, .DebitParticulars = "TO RD", .CreditParticulars = "FROM SB"}
+    End Function
+
+    ' An RD account (type 25) of 100 a month for 12 months, with its deposit row.
+    Private Shared Function OpenRD(ByVal custNo As Integer) As Double
+        Dim acno As Double = DailyDepositJobTests.OpenAccount(custNo, "LATA NAIR", 25)
+        Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = acno, .Scheme = 25, .DepositDate = WorkingDate, .DateOfDeposit = WorkingDate,
+            .PeriodMonth = 12, .InstallmentFrequency = 1, .InstallmentAmount = 100D, .MaturityDate = WorkingDate.AddMonths(12),
+            .Status = EnumClass.AccountStatusEnum.OpenAccount}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Return acno
+    End Function
+
+End Class
