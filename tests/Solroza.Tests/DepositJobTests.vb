@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
-' a series of FD receipts taken into stock and passed.
+' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -75,6 +75,30 @@ Public Class DepositJobTests
             Assert.False(back.IsValidForInterestPayment(0))
             Assert.Equal(back.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0526") & "|", back.ErrorStr)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AMaturedFDIsRenewedAtThePatternsRate()
+        Client.Run(AddressOf RenewalScenario)
+    End Sub
+
+    ' A deposit of 10000 for 6 months made on 14-Jun-2026 matures on the working date with 10300; its
+    ' renewal for another 6 months (bTrnFixedDeposit.GetRenewalMaturityAmount) takes the pattern's rate
+    ' for 6 months and matures on 14-Jun-2027 with 10609.
+    Private Shared Sub RenewalScenario()
+        EnterRatePattern()
+        Dim fd As Double = OpenAccount(NewCustomer("SUDHA PAI"), "SUDHA PAI", 20)
+        Dim opened As Date = WorkingDate.AddMonths(-6)
+        Dim dm As New bDepositMaster With {.BranchCode = 1, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = opened,
+            .DateOfDeposit = opened, .PeriodMonth = 6, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 6D, .MaturityDate = WorkingDate, .InterestIndicator = 2, .MaturityAmount = 10300D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim trn As New bTrnFixedDeposit
+        Dim rate As Single, matDate As Object = Nothing, matAmount As Decimal
+        Assert.True(trn.GetRenewalMaturityAmount(Pattern, WorkingDate, 10300D, 0, 6, fd, 1, rate, matDate, matAmount))
+        Assert.Equal(6.0F, rate)
+        Assert.Equal(WorkingDate.AddMonths(6), CDate(matDate))
+        Assert.Equal(10609D, matAmount)
     End Sub
 
     <Fact>
