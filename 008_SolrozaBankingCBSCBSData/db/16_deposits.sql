@@ -83,3 +83,29 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount, CalculateMaturityAmount) VALUES
   (20, 'INR', 0, 'FIXED DEPOSIT', 'FD', 'F', 'M', 1, 120, 1000, 10000000, 100, 1)
 GO
+
+-- FD receipt stock: one row a series of receipt numbers (Auto numbered by dFDStock.InsertUpdateRecord).
+CREATE TABLE FDStock (
+  Auto int NOT NULL,
+  SchemeAlpha varchar(10),
+  Series varchar(10),
+  StartingNo int,
+  EndingNo int,
+  Authorised tinyint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  EntryDate datetime,
+  AuthoDate datetime,
+  SeriesOver tinyint,
+  SchemeCode smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Starting row: the recurring deposit account type 25 (deposits, base type 6 as the code compares deposit
+-- accounts with it; scheme nature R: standing instructions and instalments read it), 6 to 120 instalments.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, SchemeNature, DepositPeriodUnit, MinimumPeriod, MaximumPeriod,
+  MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
+  (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
+GO

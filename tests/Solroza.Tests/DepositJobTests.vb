@@ -5,7 +5,8 @@ Imports Solroza.Banking.CBS.Enums
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
-' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back.
+' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
+' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -74,6 +75,53 @@ Public Class DepositJobTests
             Assert.False(back.IsValidForInterestPayment(0))
             Assert.Equal(back.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0526") & "|", back.ErrorStr)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AMaturedFDIsRenewedAtThePatternsRate()
+        Client.Run(AddressOf RenewalScenario)
+    End Sub
+
+    ' A deposit of 10000 for 6 months made on 14-Jun-2026 matures on the working date with 10300; its
+    ' renewal for another 6 months (bTrnFixedDeposit.GetRenewalMaturityAmount) takes the pattern's rate
+    ' for 6 months and matures on 14-Jun-2027 with 10609.
+    Private Shared Sub RenewalScenario()
+        EnterRatePattern()
+        Dim fd As Double = OpenAccount(NewCustomer("SUDHA PAI"), "SUDHA PAI", 20)
+        Dim opened As Date = WorkingDate.AddMonths(-6)
+        Dim dm As New bDepositMaster With {.BranchCode = 1, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = opened,
+            .DateOfDeposit = opened, .PeriodMonth = 6, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 6D, .MaturityDate = WorkingDate, .InterestIndicator = 2, .MaturityAmount = 10300D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim trn As New bTrnFixedDeposit
+        Dim rate As Single, matDate As Object = Nothing, matAmount As Decimal
+        Assert.True(trn.GetRenewalMaturityAmount(Pattern, WorkingDate, 10300D, 0, 6, fd, 1, rate, matDate, matAmount))
+        Assert.Equal(6.0F, rate)
+        Assert.Equal(WorkingDate.AddMonths(6), CDate(matDate))
+        Assert.Equal(10609D, matAmount)
+    End Sub
+
+    <Fact>
+    Public Sub FDReceiptStockIsTakenInAndPassed()
+        Client.Run(AddressOf StockScenario)
+    End Sub
+
+    ' A series of 100 FD receipts (after those of earlier runs) entered and passed by the checker; a
+    ' range not starting on a number ending in 1 is refused by the code's check.
+    Private Shared Sub StockScenario()
+        DailyDepositJobTests.OpenBranch() ' the passing is dated by head office (9999)
+        Dim start As Integer = New dFDStock().GetRecord(0, "select * from fdstock where series='J16'").Rows.Count * 100 + 1
+        Dim bad As New bFDStock With {.Series = "J16", .StartingNo = start + 1, .EndingNo = start + 99, .Operator_Renamed = 1}
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0458") & "|", bad.ErrorStr)
+        Dim stock As New bFDStock With {.Series = "J16", .StartingNo = start, .EndingNo = start + 99, .Operator_Renamed = 1, .SchemeCode = 20}
+        Assert.True(stock.IsValid(), stock.ErrorStr)
+        Assert.True(stock.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
+        Assert.True(stock.GetRecordBySeries_No("J16", start))
+        Assert.True(New bFDStock().PassReject(stock.Auto_Renamed, Checker(), EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.True(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 100))
     End Sub
 
     Private Shared Function NewCustomer(ByVal name As String) As Integer
