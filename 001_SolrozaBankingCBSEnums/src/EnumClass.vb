@@ -4389,7 +4389,7 @@ Public Class EnumClass
         AbstractAnnuity
         PurwaAnnuity
         SpecialDeposit
-        FixedDeposit
+        FixedDeposit = 6
         LoanAgainstDeposit
         SbPassbook
         CaPassbook
