@@ -165,3 +165,72 @@ GO
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
   (50, 'INR', 5, 'TERM LOAN', 'TL')
 GO
+
+-- Cross-currency legs of a voucher (dTrnCrossCurrency); a voucher read back whose amount differs
+-- from its currency amount (the disbursement voucher sets no currency amount) looks its leg up here.
+IF OBJECT_ID('TrnCrossCurrency') IS NULL
+CREATE TABLE TrnCrossCurrency (
+  BranchCode int,
+  TrnDate datetime,
+  DailyAuto int,
+  ScrollID int,
+  TDBatchNumber int,
+  AcNo numeric(18,0),
+  AcNoCurrencyCode varchar(3),
+  CurrencyCode varchar(3),
+  CrDr smallint,
+  Amount money,
+  CurrencyAmount money,
+  OrigAmount money,
+  BuyingRate decimal(18,8),
+  SellingRate decimal(18,8),
+  OrigBuyingRate decimal(18,8),
+  OrigSellingRate decimal(18,8),
+  AdjAmount money,
+  AdjInd smallint,
+  AdjRate decimal(18,8),
+  AdjSelPurInd smallint,
+  TransactionCode int,
+  Particulars varchar(200),
+  Status smallint
+)
+GO
+
+-- Loan parameters of an account type and currency (bLoanAccountTypePara / dLoanAccountTypePara: where
+-- actype = n); a limit's check reads the joint-member limit here.
+IF OBJECT_ID('AccountTypeLoan') IS NULL
+CREATE TABLE AccountTypeLoan (
+  AcType smallint NOT NULL,
+  CurrencyCode varchar(3) NOT NULL,
+  LoanType smallint,
+  InstFrequency smallint,
+  InstallmentType smallint,
+  PeriodOfLoanYear smallint,
+  PeriodOfLoanMonth smallint,
+  MorotoriumPeriodYear smallint,
+  MorotoriumPeriodMonth smallint,
+  RatePer decimal(9,4),
+  Purpose smallint,
+  SubPurpose smallint,
+  SubSector smallint,
+  PrioritySector smallint,
+  SSI smallint,
+  GovtGuarantee smallint,
+  Refinance smallint,
+  AllowChanges smallint,
+  BadDebtPareReq smallint,
+  CreditGLAc numeric(18,0),
+  DebitPLAc numeric(18,0),
+  DrIntApplyPeriod smallint,
+  ProvFreq smallint,
+  ProvDate datetime,
+  NextProvDate datetime,
+  IsOnlyforMarried smallint,
+  IsReceivablePartyDebit smallint,
+  IsGoldMaxplus smallint,
+  LimitforJointMember money,
+  RestrictUnAuthoCrEntry smallint,
+  Opr int,
+  PRIMARY KEY (AcType, CurrencyCode)
+)
+GO

@@ -3,14 +3,17 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J19 loans, run as the client runs it on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026, loan type 50 of base type 5): a borrower with an SB
-' account and a term loan of 100000 sanctioned for 12 monthly instalments (the schedule the code
-' computes read back), the loan passed with its disbursement of 100000 scheduled, the first EMI marked
-' paid on the schedule and the principal due read back.
+' starting data (loan type 50 of base type 5): a borrower with an SB account and a term loan of 100000
+' sanctioned for 12 monthly instalments (the schedule the code computes read back), the loan passed
+' with its disbursement of 100000 scheduled and paid out to the SB account by transfer, the first EMI
+' marked paid on the schedule and the principal due read back. The accounts are kept at branch 1019,
+' a copy of branch 1: the code reads an account's branch from the top of a 13-digit number
+' (gBranchCode), and branch 1's shorter numbers make every voucher look inter-branch.
 Public Class LoanJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const LoanType As Integer = 50
+    Private Const Br As Integer = 1019
 
     <Fact>
     Public Sub ATermLoanIsSanctionedScheduledAndItsFirstInstalmentRepaid()
@@ -19,7 +22,9 @@ Public Class LoanJobTests
 
     Private Shared Sub LoanScenario()
         CreatePostingProcedures()
-        SetPassingLimit(9, 1000000D)
+        CopyBranch(Br)
+        FirstEntryByTransfer(10) : FirstEntryByTransfer(LoanType)
+        SetPassingLimit(9, 1000000D, Br)
         Dim sb As Double = OpenAccount("RAVI KUMAR", 10, 0)
         Dim loan As Double = OpenAccount("RAVI KUMAR", LoanType, 100000D)
 
@@ -29,7 +34,7 @@ Public Class LoanJobTests
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1027"), bad.ErrorStr)
 
         ' Sanction: 100000 in 12 monthly equated instalments from the next month.
-        Dim ld As New bLoanDetails With {.Acno = loan, .BranchCode = 1, .Principle = 100000D, .NumberOfInst = 12,
+        Dim ld As New bLoanDetails With {.Acno = loan, .BranchCode = Br, .Principle = 100000D, .NumberOfInst = 12,
             .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 8334D, .LoanType = 0,
             .FirstInstDate = WorkingDate.AddMonths(1), .NextInstDate = WorkingDate.AddMonths(1),
             .LoanMaturityDate = WorkingDate.AddMonths(12)}
@@ -58,10 +63,28 @@ Public Class LoanJobTests
 
         ' The loan account is passed and its one disbursement of 100000 scheduled.
         PassAccount(loan)
-        Dim disb As New bDisbursementSchedule With {.Acno = loan, .BranchCode = 1, .DisbNo = 1, .DisbDate = WorkingDate,
+        Dim disb As New bDisbursementSchedule With {.Acno = loan, .BranchCode = Br, .DisbNo = 1, .DisbDate = WorkingDate,
             .DisbAmount = 100000D, .Operator_Renamed = 1, .Authorised = 1}
         Assert.True(disb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(100000D, CDec(disb.GetList(loan).Rows(0)("DisbAmount")))
+
+        ' Its limit of 100000 (drawing power 100000) is entered and passed; a limit of no amount is refused.
+        Dim nilLimit As bLimitAccount = Limit(loan, 0D)
+        Assert.False(nilLimit.IsValid())
+        Assert.Equal(nilLimit.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0970") & "|", nilLimit.ErrorStr)
+        MaxLimitPerAccount(LoanType, 500000D)
+        Dim lmt As bLimitAccount = Limit(loan, 100000D)
+        Assert.True(lmt.IsValid(), lmt.ErrorStr)
+        Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, Br, loan, 1S, 2))
+
+        ' The 100000 is paid out to the SB account by transfer: Dr loan / Cr SB, passed as one batch.
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(loan, sb, 100000D), Br), autho.ErrorStr)
+        Dim sbAc As New bAccounts, loanAc As New bAccounts
+        Assert.True(sbAc.GetRecord(sb)) : Assert.True(loanAc.GetRecord(loan))
+        Assert.Equal(100000D, sbAc.AccountMaster.ClearBalance)
+        Assert.Equal(-100000D, loanAc.AccountMaster.ClearBalance)
 
         ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
         Dim first As DataRow = sch.Rows(0)
@@ -92,20 +115,59 @@ Public Class LoanJobTests
     End Sub
 
 
-    ' The passing level's transfer and cash limits for branch 1's grade (grade 1), entered or updated.
-    Private Shared Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal)
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(level, 1S, "INR")
-        pl.Code = level : pl.BranchGrade = 1S : pl.CurrencyCode = "INR"
-        pl.CreditCash = limit : pl.CreditTransfer = limit : pl.DebitCash = limit : pl.DebitTransfer = limit
-        pl.IBEntryAllowed = True ' branch 1's account numbers read as another branch's (gBranchCode)
-        Assert.True(pl.InsertUpdateRecord())
+    ' The most the type allows as one account's limit at the branch.
+    Private Shared Sub MaxLimitPerAccount(ByVal acType As Short, ByVal amount As Decimal)
+        Dim t As New bAccountTypeBr
+        Assert.True(t.GetRecord(acType, Br, "INR"))
+        If t.MaxLimitAllowedPerAc = amount Then Return
+        t.MaxLimitAllowedPerAc = amount
+        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' Limit 1 of the account, sanctioned on the working date for a year.
+    Private Shared Function Limit(ByVal acno As Double, ByVal amount As Decimal) As bLimitAccount
+        Return New bLimitAccount With {.BranchCode = Br, .Acno = acno, .LimitNumber = 1, .Amount = amount, .DrawingPower = amount,
+            .SanctionDate = WorkingDate, .EffectiveDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
+            .DocEffectiveDate = WorkingDate, .DocRenewalDate = WorkingDate.AddYears(1), .DocumentDate = WorkingDate,
+            .Authorised = 2, .Operator_Renamed = 1, .EntryNode = 3}
+    End Function
+
+    ' Dr one account / Cr the other as one transfer scroll at the branch; gives the scroll number.
+    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal) As Integer
+        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
+        cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Return dr.ScrollID
+    End Function
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J19 LOAN", .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+    ' Accounts of the type may take their first entry by transfer (the disbursement is one).
+    Private Shared Sub FirstEntryByTransfer(ByVal acType As Short)
+        Dim t As New bAccountType
+        Assert.True(t.GetRecord(acType, "INR"))
+        If t.FirstEntryTrfAllowed = 1 Then Return
+        t.FirstEntryTrfAllowed = 1
+        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' The branch entered once as a copy of branch 1 (same working date and grade).
+    Private Shared Sub CopyBranch(ByVal code As Integer)
+        Dim b As New bBranchMaster
+        If b.GetRecord(code) Then Return
+        Assert.True(b.GetRecord(1))
+        b.Code = code : b.Name = "J19 BRANCH" : b.AlphaCode = "J19"
+        b.HODesignatedStatus = CType(1, EnumClass.BranchStatusEnum) ' on line: the data layer reads 0 as off-line
+        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
     ' An authorised customer (created once per run) with an account of the type, passed; a loan
@@ -113,19 +175,18 @@ Public Class LoanJobTests
     Private Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal limit As Decimal) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, acType)
-        ac.AcNo = If(last = 0, 1000000001L + acType * 1000000L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
+        Dim last As Long = ac.GetLastAccountNo(Br, acType)
+        ac.AcNo = If(last = 0, Br * 1000000000L + acType * 1000000L + 1, last + 1)
+        ac.BranchCode = Br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        ac.AllowAccessFromOtherBranch = 1 ' numbers of branch 1 are shorter than the 12 digits gBranchCode reads a branch from
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         If acType <> LoanType Then PassAccount(ac.AcNo)
         Return ac.AcNo

@@ -1,0 +1,89 @@
+-- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
+-- stand-in (stubs/SqlServer) into PostgreSQL.
+-- Limits, credit lines and securities (J20): the security captions, the security data of a limit and
+-- the security master, as bLimitAccount, bSecurityMaster and bSecurityData (007) fill and read them and
+-- dSecurityData / dSecurityMaster (008) select them. LimitAccount stands in 06_accounts.sql.
+-- Batches are split on lines holding just GO.
+
+-- The fields of a security base type (FieldNumber 99 carries the security's value).
+IF OBJECT_ID('SecurityCaption') IS NULL
+CREATE TABLE SecurityCaption (
+  SecurityBaseCode smallint NOT NULL,
+  FieldNumber smallint NOT NULL,
+  Caption varchar(100),
+  TabIndex smallint,
+  PRIMARY KEY (SecurityBaseCode, FieldNumber)
+)
+GO
+
+-- The values of each security field of a limit (one row per serial number and field).
+IF OBJECT_ID('SecurityData') IS NULL
+CREATE TABLE SecurityData (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  LimitNumber smallint NOT NULL,
+  SecurityBaseCode smallint,
+  SecurityCode smallint,
+  SecurityId int,
+  SecurityType smallint,
+  SerialNumber smallint NOT NULL,
+  FieldNumber smallint NOT NULL,
+  ValueN money,
+  ValueV varchar(255),
+  ValueD datetime,
+  TotalSec money,
+  Status smallint,
+  PRIMARY KEY (Acno, LimitNumber, SerialNumber, FieldNumber)
+)
+GO
+
+-- A customer's security (bSecurityMaster): its amount and what limits use of it.
+IF OBJECT_ID('SecurityMaster') IS NULL
+CREATE TABLE SecurityMaster (
+  BranchCode int,
+  CustomerNo int,
+  SecurityBaseCode smallint,
+  SecurityId int NOT NULL PRIMARY KEY,
+  FieldCode smallint,
+  MortgageNo varchar(50),
+  Amount money,
+  SecurityAmount money,
+  UsedAmount money,
+  OldValue money,
+  EntryOpr int,
+  EntrySpr int,
+  EntryNode int,
+  EntryTime datetime,
+  AllotmentOpr int,
+  AllotmentNode int,
+  Authorised smallint,
+  Status smallint
+)
+GO
+
+-- Natures of security (a statistics list: bStatistics with spStatictics.SecurityNature, where Code = n
+-- and LangID); BaseCode tells a clean security, InsuranceReqd whether it must be insured.
+IF OBJECT_ID('SecurityNature') IS NULL
+CREATE TABLE SecurityNature (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  BaseCode smallint,
+  InsuranceReqd smallint,
+  Margin decimal(9,4),
+  Amount money,
+  UsedAmount money,
+  MaxAmountPerAc money,
+  LangID varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangID)
+)
+GO
+
+-- Rules the bank has switched on (DataCommon.IsRuleEnable: select RuleNo from rulemaster where
+-- isenable=1); none are on to start with.
+IF OBJECT_ID('RuleMaster') IS NULL
+CREATE TABLE RuleMaster (
+  RuleNo int NOT NULL PRIMARY KEY,
+  Descr varchar(200),
+  IsEnable smallint
+)
+GO
