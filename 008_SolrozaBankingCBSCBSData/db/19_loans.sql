@@ -234,3 +234,38 @@ CREATE TABLE AccountTypeLoan (
   PRIMARY KEY (AcType, CurrencyCode)
 )
 GO
+
+-- Pre-closure entries of a loan (bLoanPrecloser / dLoanPreCloser; Auto is the next number).
+IF OBJECT_ID('LoanPreCloser') IS NULL
+CREATE TABLE LoanPreCloser (
+  Auto int NOT NULL PRIMARY KEY,
+  BranchCode int,
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  AdjustmentType smallint,
+  Amount money,
+  Charges money,
+  SysCalcCharges money,
+  PrecloserCharges money,
+  ChargesCommPattern int,
+  ChargesCommSubPattern int,
+  STChargesVoucherInfo varchar(255),
+  NewNoOfInstalment int,
+  NewInstAmt money,
+  RefDailyAutoNo int,
+  RefCashierAutoNo int,
+  RefClgAuto int,
+  RefClgTrnDate datetime,
+  ScrollID int,
+  TDBatchNumber int,
+  Operator int,
+  Supervisor int,
+  EntryDate datetime,
+  AuthoriseDate datetime,
+  EntryNode int,
+  AuthorisedNode int,
+  Authorised smallint,
+  PostingStatus smallint,
+  Status smallint
+)
+GO

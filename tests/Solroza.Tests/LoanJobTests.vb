@@ -4,11 +4,13 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J19 loans, run as the client runs it on the SQL Server stand-in with the database folder's
 ' starting data (loan type 50 of base type 5): a borrower with an SB account and a term loan of 100000
-' sanctioned for 12 monthly instalments (the schedule the code computes read back), the loan passed
-' with its disbursement of 100000 scheduled and paid out to the SB account by transfer, the first EMI
-' marked paid on the schedule and the principal due read back. The accounts are kept at branch 1019,
-' a copy of branch 1: the code reads an account's branch from the top of a 13-digit number
-' (gBranchCode), and branch 1's shorter numbers make every voucher look inter-branch.
+' sanctioned for 12 monthly instalments (the schedule the code computes read back); the loan passed,
+' its limit of 100000 entered and passed, its disbursement scheduled and paid out to the SB account by
+' transfer within that drawing power; the first EMI repaid from SB, marked on the schedule with its
+' interest/principal split and the principal due read back; a pre-closure of the rest entered.
+' The accounts are kept at branch 1019, a copy of branch 1: the code reads an account's branch from the
+' top of a 13-digit number (gBranchCode), and branch 1's shorter numbers make every voucher look
+' inter-branch.
 Public Class LoanJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -89,6 +91,10 @@ Public Class LoanJobTests
         ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
         Dim first As DataRow = sch.Rows(0)
         Dim emi As Decimal = CDec(first("Amount"))
+        Dim repay As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(repay.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(sb, loan, emi), Br), repay.ErrorStr)
+        Assert.True(loanAc.GetRecord(loan))
+        Assert.Equal(emi - 100000D, loanAc.AccountMaster.ClearBalance)
         Assert.True(back.MarkPaidDateInRepaySchd(loan, emi, emi, WorkingDate.AddMonths(1)))
         Dim paid As New bLoanRepaymentsSchedule
         Assert.True(paid.GetRecord(loan, 1S))
@@ -97,6 +103,25 @@ Public Class LoanJobTests
         Assert.True(paid.GetRecord(loan, 2S))
         Assert.Equal(0D, paid.CreditAmount)
         Assert.Equal(CDec(first("PrincipleBreakUp")), back.GetDuePrincipleFromSch(loan, WorkingDate.AddMonths(1)))
+        ' The repayment splits into the instalment's interest and principal.
+        Dim split As DataRow = New bLoanRepaymentsSchedule().GetList(loan).Rows(0)
+        Assert.Equal(CDec(first("Interest")), CDec(split("InterestRecv")))
+        Assert.Equal(CDec(first("PrincipleBreakUp")), CDec(split("PrincipleRecv")))
+        Assert.Equal(emi, CDec(split("InterestRecv")) + CDec(split("PrincipleRecv")))
+
+        ' Pre-closure of what is left: more than the balance is refused, the balance is entered.
+        Dim left As Decimal = 100000D - emi
+        Dim over As New bLoanPrecloser With {.AcNo = loan, .BranchCode = Br, .TrnDate = WorkingDate, .Amount = left + 1D}
+        Assert.False(over.IsValid(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(" Precloser amount amount must be less than or equal to balance " & left.ToString("0.00"), over.ErrorStr)
+        Dim pc As New bLoanPrecloser With {.AcNo = loan, .BranchCode = Br, .TrnDate = WorkingDate, .Amount = left,
+            .EntryDate = WorkingDate, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(pc.IsValid(EnumClass.DataUpdateEnum.Insert), pc.ErrorStr)
+        Assert.True(pc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim pcBack As New bLoanPrecloser
+        Assert.True(pcBack.GetRecord(pc.Auto_Renamed))
+        Assert.Equal(left, pcBack.Amount)
+        Assert.True(pcBack.CheckAcNoExitsInPrecloser(CLng(loan)))
     End Sub
 
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used.
