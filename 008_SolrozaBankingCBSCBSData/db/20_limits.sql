@@ -87,3 +87,43 @@ CREATE TABLE RuleMaster (
   IsEnable smallint
 )
 GO
+
+-- The field values of a customer's security in the security master (dSecurityMastDet: where securityId = n).
+IF OBJECT_ID('SecurityMastDet') IS NULL
+CREATE TABLE SecurityMastDet (
+  SecurityId int NOT NULL,
+  SecurityBaseCode smallint,
+  SerialNumber smallint NOT NULL,
+  FieldNumber smallint NOT NULL,
+  Caption varchar(100),
+  ValueN money,
+  ValueV varchar(255),
+  ValueD datetime,
+  Status smallint,
+  PRIMARY KEY (SecurityId, SerialNumber, FieldNumber)
+)
+GO
+
+-- Sweeps from a source account into a destination (bFundsSweeping); a debit beyond the balance and
+-- drawing power looks here for funds to cover it before it is refused.
+IF OBJECT_ID('FundsSweeping') IS NULL
+CREATE TABLE FundsSweeping (
+  Auto int NOT NULL PRIMARY KEY,
+  BranchCode int,
+  SourceAcno numeric(18,0),
+  DestinationAcno numeric(18,0),
+  DestMinBal money,
+  MaxAmtForTrf money,
+  InMultipleOf money,
+  EffectiveFrom datetime,
+  ValidUpto datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint
+)
+GO
+
+-- Debits waiting for authorisation on an account, read with a sweep's source balance (dFundsSweeping.GetValidListForTrf).
+ALTER TABLE AccountMaster ADD ShadowDr money
+GO

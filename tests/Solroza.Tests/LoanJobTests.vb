@@ -13,9 +13,9 @@ Imports Solroza.Banking.CBS.Enums
 ' inter-branch.
 Public Class LoanJobTests
 
-    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
-    Private Const LoanType As Integer = 50
-    Private Const Br As Integer = 1019
+    Friend Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Friend Const LoanType As Integer = 50
+    Friend Const Br As Integer = 1019
 
     <Fact>
     Public Sub ATermLoanIsSanctionedScheduledAndItsFirstInstalmentRepaid()
@@ -125,7 +125,7 @@ Public Class LoanJobTests
     End Sub
 
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used.
-    Private Shared Sub PassAccount(ByVal acno As Double)
+    Friend Shared Sub PassAccount(ByVal acno As Double)
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("j19loan") Then
             user = New bUsers With {.AlphaCode = "j19loan", .Name = "J19 OFFICER", .BranchCode = 1, .LogInBranch = 1,
@@ -141,7 +141,7 @@ Public Class LoanJobTests
 
 
     ' The most the type allows as one account's limit at the branch.
-    Private Shared Sub MaxLimitPerAccount(ByVal acType As Short, ByVal amount As Decimal)
+    Friend Shared Sub MaxLimitPerAccount(ByVal acType As Short, ByVal amount As Decimal)
         Dim t As New bAccountTypeBr
         Assert.True(t.GetRecord(acType, Br, "INR"))
         If t.MaxLimitAllowedPerAc = amount Then Return
@@ -150,7 +150,7 @@ Public Class LoanJobTests
     End Sub
 
     ' Limit 1 of the account, sanctioned on the working date for a year.
-    Private Shared Function Limit(ByVal acno As Double, ByVal amount As Decimal) As bLimitAccount
+    Friend Shared Function Limit(ByVal acno As Double, ByVal amount As Decimal) As bLimitAccount
         Return New bLimitAccount With {.BranchCode = Br, .Acno = acno, .LimitNumber = 1, .Amount = amount, .DrawingPower = amount,
             .SanctionDate = WorkingDate, .EffectiveDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
             .DocEffectiveDate = WorkingDate, .DocRenewalDate = WorkingDate.AddYears(1), .DocumentDate = WorkingDate,
@@ -158,7 +158,7 @@ Public Class LoanJobTests
     End Function
 
     ' Dr one account / Cr the other as one transfer scroll at the branch; gives the scroll number.
-    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal) As Integer
+    Friend Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal) As Integer
         Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
@@ -177,7 +177,7 @@ Public Class LoanJobTests
     End Function
 
     ' Accounts of the type may take their first entry by transfer (the disbursement is one).
-    Private Shared Sub FirstEntryByTransfer(ByVal acType As Short)
+    Friend Shared Sub FirstEntryByTransfer(ByVal acType As Short)
         Dim t As New bAccountType
         Assert.True(t.GetRecord(acType, "INR"))
         If t.FirstEntryTrfAllowed = 1 Then Return
@@ -186,7 +186,7 @@ Public Class LoanJobTests
     End Sub
 
     ' The branch entered once as a copy of branch 1 (same working date and grade).
-    Private Shared Sub CopyBranch(ByVal code As Integer)
+    Friend Shared Sub CopyBranch(ByVal code As Integer)
         Dim b As New bBranchMaster
         If b.GetRecord(code) Then Return
         Assert.True(b.GetRecord(1))
@@ -197,7 +197,7 @@ Public Class LoanJobTests
 
     ' An authorised customer (created once per run) with an account of the type, passed; a loan
     ' account carries its sanctioned limit.
-    Private Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal limit As Decimal) As Double
+    Friend Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal limit As Decimal) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
             .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}

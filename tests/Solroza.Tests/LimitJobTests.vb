@@ -1,0 +1,58 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J20 limits, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019: a
+' borrower's security (gold, 60000) in the security master, a limit of 50000 with drawing power 50000
+' on his advance account (type 50), passed; a debit of 30000 within it passes, a second one of 30000
+' beyond it is refused when passed.
+Public Class LimitJobTests
+
+    <Fact>
+    Public Sub ADebitWithinTheDrawingPowerPassesAndOneBeyondIsRefused()
+        Client.Run(AddressOf LimitScenario)
+    End Sub
+
+    Private Shared Sub LimitScenario()
+        CreatePostingProcedures()
+        LoanJobTests.CopyBranch(LoanJobTests.Br)
+        SetPassingLimit(9, 1000000D, LoanJobTests.Br)
+        LoanJobTests.FirstEntryByTransfer(10) : LoanJobTests.FirstEntryByTransfer(LoanJobTests.LoanType)
+        LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
+        Dim sb As Double = LoanJobTests.OpenAccount("MEERA PATEL", 10, 0)
+        Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", LoanJobTests.LoanType, 0)
+        LoanJobTests.PassAccount(adv)
+        Dim custNo As Integer = New bAccounts().gCustomerID(adv)
+
+        ' Her gold, 60000, is entered as a security.
+        Dim sec As New bSecurityMaster
+        sec.CustomerNo = custNo : sec.BranchCode = LoanJobTests.Br : sec.SecurityBaseCode = 1 : sec.SecurityId = sec.GetNextSecurityID()
+        sec.SecurityAmount = 60000D : sec.EntryOpr = 1 : sec.EntryNode = 3 : sec.EntryTime = LoanJobTests.WorkingDate
+        Assert.True(sec.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim secBack As New bSecurityMaster
+        Assert.True(secBack.GetRecordBySecurityID(sec.SecurityId))
+        Assert.Equal(60000D, secBack.SecurityAmount)
+
+        ' The limit of 50000 against it gives the account its drawing power.
+        Dim lmt As bLimitAccount = LoanJobTests.Limit(adv, 50000D)
+        Assert.True(lmt.IsValid(), lmt.ErrorStr)
+        Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, adv, 1S, 2))
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(adv))
+        Assert.Equal(50000D, ac.AccountMaster.DrawingPower)
+
+        ' 30000 within the limit passes; 30000 more would overdraw it and is refused.
+        Dim within As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(within.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(adv, sb, 30000D), LoanJobTests.Br), within.ErrorStr)
+        Dim beyond As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Dim scroll As Integer = LoanJobTests.Transfer(adv, sb, 30000D)
+        Assert.False(beyond.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, LoanJobTests.Br))
+        ' The code's own balance-short message names the 10000 the debit lacks.
+        Assert.StartsWith(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "10000.00") & "|", beyond.ErrorStr)
+        Assert.True(ac.GetRecord(adv))
+        Assert.Equal(-30000D, ac.AccountMaster.ClearBalance)
+        Assert.True(New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, scroll, LoanJobTests.Br))
+    End Sub
+
+End Class
