@@ -1,0 +1,183 @@
+-- Charges, service tax, waivers and reversals (J23). Plain SQL Server DDL; columns and types as the
+-- data classes (dChargesMaster, dSTaxMaster, dSTaxPatterns, dSTaxAddOns, dChargesSubPatternSTaxMst,
+-- dChargesSubPatternSlab, dWaiveCharges, dChargesReversal) and the business classes name them.
+-- Batches are split on lines holding just GO.
+
+-- Charge heads (bChargesMaster; the data layer keys them on ChargesNo).
+CREATE TABLE ChargesMaster (
+  ChargesNo smallint NOT NULL,
+  Description varchar(100),
+  IsPeriodical varchar(5),
+  GroupCode smallint,
+  Supervisor int,
+  Operator int,
+  IsAuthorised tinyint,
+  AuthorisationDate datetime,
+  Status tinyint,
+  IsApplicable tinyint,
+  FreeMonthsForChg smallint,
+  CorrectionNotAllowed smallint,
+  PRIMARY KEY (ChargesNo)
+)
+GO
+
+-- Service tax heads (bsTaxMaster; Code numbered by dSTaxMaster).
+CREATE TABLE STaxMaster (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  HeadingItem smallint,
+  GLAcNo numeric(18,0),
+  RecGlAcNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+
+-- Service tax slabs of a tax head's pattern (STaxPatterns; Auto, PatternCode and Slab numbered by
+-- dSTaxPatterns).
+CREATE TABLE STaxPatterns (
+  Auto int NOT NULL,
+  TaxCode smallint,
+  PatternCode smallint,
+  PatternName varchar(100),
+  ValidFrom datetime,
+  ValidTo datetime,
+  Slab smallint,
+  FromRS money,
+  ToRS money,
+  Flat money,
+  Base money,
+  Minimum money,
+  PartOf money,
+  Charge money,
+  Percentage money,
+  Round money,
+  Maximum money,
+  Exemption money,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Add-on taxes of a tax pattern (TaxAddOns / dSTaxAddOns).
+CREATE TABLE STaxAddOns (
+  TaxCode smallint NOT NULL,
+  PatternCode smallint NOT NULL,
+  TaxAddOnItemCode smallint NOT NULL,
+  Rate money,
+  Exemption money,
+  PRIMARY KEY (TaxCode, PatternCode, TaxAddOnItemCode)
+)
+GO
+
+-- The service tax pattern of a charge sub-pattern (bChargesSubPatternSTaxMst).
+CREATE TABLE ChargesSubPatternSTaxMst (
+  ChargesPatNo varchar(20) NOT NULL,
+  ChargesSubPatNo varchar(20) NOT NULL,
+  STaxCode smallint,
+  STaxPatCode smallint,
+  TaxCalcInd smallint,
+  Status smallint,
+  PRIMARY KEY (ChargesPatNo, ChargesSubPatNo)
+)
+GO
+
+-- Slabs of a charge sub-pattern (bChargesSubPatternSlab; auto numbered by the business class).
+CREATE TABLE ChargesSubPatternSlab (
+  Auto int NOT NULL,
+  PatternNo varchar(20),
+  SubPatternNo varchar(20),
+  EffFrom datetime,
+  EffTo datetime,
+  SlabNo smallint,
+  SlabFrom money,
+  SlabTo money,
+  Fixed money,
+  Flat money,
+  Free int,
+  PerUnitCharge money,
+  BlockNo smallint,
+  BlockCharge money,
+  Charge money,
+  Percentage money,
+  Minimum money,
+  Maximum money,
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  AuthorisationDate datetime,
+  Status tinyint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Charges waived on an account, against the charge voucher (bWaiveCharges; Auto from dWaiveCharges).
+CREATE TABLE WaiveCharges (
+  Auto int NOT NULL,
+  Branchcode int,
+  Acno numeric(18,0),
+  Trndate datetime,
+  DailyAuto int,
+  DailyTrnDate datetime,
+  Amount money,
+  RevChgAmt money,
+  Remarks varchar(200),
+  Opr smallint,
+  EntryNode int,
+  Spr smallint,
+  AuthoNode int,
+  Status smallint,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Charges reversed on an account (bChargesReversal; Auto from dChargesReversal).
+CREATE TABLE ChargesReversal (
+  Auto int NOT NULL,
+  Branchcode int,
+  Batchid int,
+  Acno numeric(18,0),
+  Trndate datetime,
+  InspAuto int,
+  ChgApplyDate datetime,
+  ChargesAmt money,
+  ReversalAmt money,
+  Opr smallint,
+  EntryNode int,
+  Spr smallint,
+  AuthoNode int,
+  Status smallint,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Cross-currency details of a voucher (bTrnCrossCurrency): a voucher read back for passing looks here
+-- when its amount differs from its currency amount, as the charge vouchers (no currency amount) do.
+IF OBJECT_ID('TrnCrossCurrency') IS NULL
+CREATE TABLE TrnCrossCurrency (
+  DailyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0),
+  AcNoCurrencyCode varchar(10),
+  CurrencyCode varchar(10),
+  CrDr smallint,
+  Amount money,
+  CurrencyAmount money,
+  BuyingRate float,
+  SellingRate float,
+  OrigBuyingRate float,
+  OrigSellingRate float,
+  OrigAmount money,
+  AdjAmount money,
+  AdjInd smallint,
+  AdjRate float,
+  AdjSelPurInd smallint,
+  Particulars varchar(200),
+  ScrollID int,
+  TDBatchNumber int,
+  TransactionCode varchar(20),
+  Status smallint,
+  PRIMARY KEY (DailyAuto, TrnDate, BranchCode)
+)
+GO

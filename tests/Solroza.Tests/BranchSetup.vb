@@ -1,0 +1,102 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' A branch of four digits for the J21-J24 tests (the code reads an account's branch from the top of a
+' 13-digit number, gBranchCode), its SB accounts and transfers there, as the client enters them.
+Friend Module BranchSetup
+
+    Public ReadOnly WorkingDate As Date = #12/14/2026#
+
+    ' A branch entered once as a copy of branch 1, with the head office (branch 9999) and a passing
+    ' limit for the starting admin (level 9); savings accounts may take their first entry by transfer.
+    Public Sub FourDigitBranch(ByVal code As Integer, ByVal name As String)
+        For Each b As KeyValuePair(Of Integer, String) In {New KeyValuePair(Of Integer, String)(9999, "HEAD OFFICE"), New KeyValuePair(Of Integer, String)(code, name)}
+            Dim br As New bBranchMaster
+            If br.GetRecord(b.Key) Then Continue For
+            Assert.True(br.GetRecord(1))
+            br.Code = b.Key : br.Name = b.Value : br.AlphaCode = If(b.Key = 9999, "HO", "B" & code)
+            Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        SetPassingLimit(9, 1000000D, code)
+        Dim sb As New bAccountType
+        Assert.True(sb.GetRecord(10, "INR"))
+        If sb.FirstEntryTrfAllowed = 1 Then Return
+        sb.FirstEntryTrfAllowed = 1
+        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' An authorised customer with a passed account of the type at the branch.
+    Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(br, acType)
+        ac.AcNo = If(last = 0, br * 1000000000L + acType * 1000000L + 1, last + 1)
+        ac.BranchCode = br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = br
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+    ' Dr one account / Cr the other as one transfer scroll at the branch, passed.
+    Public Sub TransferAt(ByVal br As Integer, ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal particulars As String)
+        Dim dr As bDailyTransactions = Voucher(br, drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, particulars)
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(br, crAc, EnumClass.TransactionNatureEnum.Credit, amount, particulars)
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, br), autho.ErrorStr)
+    End Sub
+
+    Private Function Voucher(ByVal br As Integer, ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, ByVal particulars As String) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = br, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = particulars, .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+    ' Rows the test reads back as the client's lists show them.
+    Public Function Rows(ByVal sql As String) As DataTable
+        Dim dt As New DataTable
+        Return New DataCommon().OpenDataTable(sql, dt, "t")
+    End Function
+
+    ' The vouchers of the scroll that holds the account's waiting voucher, passed one by one (the
+    ' system's charge vouchers are plain debits and credits, not a transfer batch).
+    Public Sub PassWaiting(ByVal br As Integer, ByVal acno As Double)
+        Dim waiting As DataTable = Rows("select auto from dailytransactions where authorised = 0 and branchcode = " & br &
+            " and scrollid = (select max(scrollid) from dailytransactions where authorised = 0 and acno = " & acno & ")")
+        Assert.NotEqual(0, waiting.Rows.Count)
+        For Each r As DataRow In waiting.Rows
+            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(autho.PassTrn(br, CInt(r(0))), autho.ErrorStr)
+        Next
+    End Sub
+
+    ' The clear balance of an account or of a GL head.
+    Public Function Balance(ByVal acno As Double, Optional ByVal head As Boolean = False) As Decimal
+        If head Then
+            Dim gl As New bGLPL
+            Assert.True(gl.GetRecord(acno))
+            Return gl.ClearBalance
+        End If
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(acno))
+        Return ac.AccountMaster.ClearBalance
+    End Function
+
+End Module

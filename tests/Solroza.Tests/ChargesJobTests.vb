@@ -1,0 +1,132 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J23 charges, run as the client runs them on the SQL Server stand-in: the cheque book issue charge
+' (charge 5) with a flat 50 a book and a 10% service tax pattern on top, set for savings accounts of
+' the branch's grade; two SB accounts take one and two books and are charged what the code computes;
+' the second account's charge is waived and the first's tax reversed, each refunded by transfer.
+Public Class ChargesJobTests
+
+    Private Const Br As Integer = 1023
+    Private Const IncomeHead As Double = 9999001002301
+    Private Const TaxHead As Double = 9999001002302
+    Private Const FundHead As Double = 9999001002303
+    Private Const Pattern As String = "23"
+    Private Const SubPattern As String = "1"
+
+    <Fact>
+    Public Sub AChequeBookChargeIsPostedWithItsServiceTaxThenWaived()
+        Client.Run(AddressOf ChargeScenario)
+    End Sub
+
+    Private Shared Sub ChargeScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
+        OpenHead(FundHead, "J23 FUNDING", Br)
+
+        ' A charge without number or description is refused with the code's own messages.
+        Dim bad As New bChargesMaster
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0212") &
+                     bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0213"), bad.ErrorStr)
+        ChequeBookCharge()
+
+        Dim income As Decimal = Balance(IncomeHead, True)
+        Dim accounts(1) As Double
+        For books As Integer = 1 To 2
+            Dim sb As Double = OpenAccountAt(Br, "J23 CUSTOMER " & books)
+            accounts(books - 1) = sb
+            TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
+            Dim issue As New bChequeBookStockTrnBr
+            Dim tax As Decimal, info As String = "", vinfo As String = "", msg As String = ""
+            Dim charge As Decimal = issue.getChequeBookIssueChgs(sb, 25 * books, 0, Pattern, SubPattern, tax, info, vinfo, books, 25, msg)
+            Assert.True(msg = "", msg)
+            Assert.Equal(55D * books, charge)
+            Assert.Equal(5D * books, tax)
+            Assert.True(issue.GenerateChargesVouchers(Br, sb, 25 * books, 1, 3, charge, charge, 1))
+            PassWaiting(Br, sb)
+            Assert.Equal(1000D - charge, Balance(sb))
+        Next
+        Assert.Equal(income + 165D, Balance(IncomeHead, True))
+
+        ' The second account's charge is waived and refunded; the first one's tax is reversed.
+        Dim waive As New bWaiveCharges With {.Branchcode = Br, .Acno = accounts(1), .Trndate = WorkingDate,
+            .DailyTrnDate = WorkingDate, .Amount = 110D, .RevChgAmt = 110D, .Remarks = "J23 WAIVED", .Opr = 1, .EntryNode = 3}
+        Assert.True(waive.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        TransferAt(Br, IncomeHead, accounts(1), 110D, "J23 CHARGE WAIVED")
+        Dim reversal As New bChargesReversal
+        reversal = New bChargesReversal With {.Branchcode = Br, .Batchid = reversal.GetNextBatchid(), .Acno = accounts(0), .Trndate = WorkingDate,
+            .ChgApplyDate = WorkingDate, .ChargesAmt = 55D, .ReversalAmt = 5D, .Opr = 1, .EntryNode = 3}
+        Assert.True(reversal.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        TransferAt(Br, IncomeHead, accounts(0), 5D, "J23 TAX REVERSED")
+
+        Dim saved As New bWaiveCharges
+        Assert.True(saved.GetRecord(waive.Auto))
+        Assert.Equal(accounts(1), saved.Acno)
+        Assert.Equal(110D, saved.RevChgAmt)
+        Dim rev As New bChargesReversal
+        Assert.True(rev.GetRecord(reversal.Auto))
+        Assert.Equal(5D, rev.ReversalAmt)
+        Assert.Equal(1000D, Balance(accounts(1)))
+        Assert.Equal(950D, Balance(accounts(0)))
+        Assert.Equal(income + 50D, Balance(IncomeHead, True))
+    End Sub
+
+    ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
+    ' the tax pattern above the charge; the charge set for SB accounts of the branch's grade. Once.
+    Private Shared Sub ChequeBookCharge()
+        Dim chg As New bChargesMaster
+        If Not chg.GetRecord(EnumCharges.ChargesEnum.chgChequebookIssueCharges) Then
+            chg = New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgChequebookIssueCharges,
+                .Description = "CHEQUE BOOK ISSUE CHARGES", .GroupCode = EnumClass.ChgGroupEnum.ChqBook, .IsApplicable = 1, .Operator1 = 1}
+            Assert.True(chg.IsValid(), chg.ErrorStr)
+            Assert.True(chg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(New bChargesMaster().PassReject(2, chg.ChargesNo, EnumClass.TransactionPassRejectEnum.Pass))
+        End If
+        Assert.True(chg.GetRecord(EnumCharges.ChargesEnum.chgChequebookIssueCharges))
+        Assert.Equal(1, CInt(chg.Status))
+
+        Dim sp As New bChargesSubPattern
+        If Not sp.GetRecord(Pattern, SubPattern) Then
+            Dim taxHd As New bsTaxMaster With {.Descr = "J23 SERVICE TAX", .GlAcNo = TaxHead}
+            Assert.True(taxHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim tp As New STaxPatterns With {.TaxCode = taxHd.Code, .PatternName = "J23 TEN PERCENT", .ValidFrom = WorkingDate,
+                .ValidTo = #12/31/2099#, .FromRS = 0, .ToRS = 1000000D, .Percentage = 10}
+            Assert.True(tp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            sp = New bChargesSubPattern With {.PatternNo = Pattern, .SubPatternNo = SubPattern, .Description = "J23 CHEQUE BOOK",
+                .ApplyAmtType = 6, .Operator1 = 1}
+            Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+            Dim slab As New bChargesSubPatternSlab
+            Dim slabs As DataTable = slab.GetEmptySlab()
+            Dim row As DataRow = slabs.NewRow()
+            row("PatternNo") = Pattern : row("SubPatternNo") = SubPattern : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = 0 : row("SlabTo") = 1000000D : row("Fixed") = 0 : row("Flat") = 50D : row("Free") = 0
+            row("PerUnitCharge") = 0 : row("BlockNo") = 0 : row("BlockCharge") = 0 : row("Percentage") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            slabs.Rows.Add(row)
+            Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+            Dim link As New bChargesSubPatternSTaxMst With {.ChargesPatNo = Pattern, .ChargesSubPatNo = SubPattern,
+                .STaxCode = taxHd.Code, .STaxPatCode = tp.PatternCode, .TaxCalcInd = EnumClass.TaxCalcMethod.TaxAboveItsAChargesAmt}
+            Assert.True(link.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim grade As Short = CShort(Val(branch.BranchGrade))
+        Dim setFor As New bBrGradeAcTypeCharges
+        If setFor.GetRecord(grade, 10, EnumCharges.ChargesEnum.chgChequebookIssueCharges) Then Return
+        Dim applied As New DataTable
+        For Each c As String In {"ChargesNo", "PatternNo", "Frequency", "PLAcNo", "CurrencyCode"}
+            applied.Columns.Add(c)
+        Next
+        applied.Rows.Add(CInt(EnumCharges.ChargesEnum.chgChequebookIssueCharges), Pattern, 0, IncomeHead, "INR")
+        setFor.BranchGrade = CStr(grade)
+        setFor.AcType = 10
+        setFor.LetAppliedChargesNo(applied)
+        Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+End Class
