@@ -185,23 +185,23 @@ Partial Public Class bTDSRatePattern
         Try
             ' Only the first returned row is read. NULL numbers and ids become 0, NULL text
             ' becomes "", and NULL dates stay DBNull.
-            TDSNo = IIf(IsDBNull(rsMain.Rows(0)("TDSNo").Value), 0, rsMain.Rows(0)("TDSNo").Value)
-            TDSRate = IIf(IsDBNull(rsMain.Rows(0)("TDSRate").Value), 0, rsMain.Rows(0)("TDSRate").Value)
-            StartingDate = IIf(IsDBNull(rsMain.Rows(0)("StartingDate").Value), DBNull.Value, rsMain.Rows(0)("StartingDate").Value)
-            EndingDate = IIf(IsDBNull(rsMain.Rows(0)("EndingDate").Value), DBNull.Value, rsMain.Rows(0)("EndingDate").Value)
-            MinTDSRate = IIf(IsDBNull(rsMain.Rows(0)("MinRate").Value), 0, rsMain.Rows(0)("MinRate").Value)
-            MaxTDSRate = IIf(IsDBNull(rsMain.Rows(0)("MaxRate").Value), 0, rsMain.Rows(0)("MaxRate").Value)
-            EffectiveDate = IIf(IsDBNull(rsMain.Rows(0)("EffectiveDate").Value), DBNull.Value, rsMain.Rows(0)("EffectiveDate").Value)
-            ClearDate = IIf(IsDBNull(rsMain.Rows(0)("ClearDate").Value), DBNull.Value, rsMain.Rows(0)("ClearDate").Value)
-            CreateDate = IIf(IsDBNull(rsMain.Rows(0)("CreateDate").Value), DBNull.Value, rsMain.Rows(0)("CreateDate").Value)
-            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Operator").Value), 0, rsMain.Rows(0)("Operator").Value)
-            Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor").Value), 0, rsMain.Rows(0)("Supervisor").Value)
-            Remarks = IIf(IsDBNull(rsMain.Rows(0)("Remarks").Value), "", rsMain.Rows(0)("Remarks").Value)
-            CorrectionOperator = IIf(IsDBNull(rsMain.Rows(0)("CorrectionOperator").Value), 0, rsMain.Rows(0)("CorrectionOperator").Value)
-            CorrectionSupervisor = IIf(IsDBNull(rsMain.Rows(0)("CorrectionSupervisor").Value), 0, rsMain.Rows(0)("CorrectionSupervisor").Value)
-            CorrectionDate = IIf(IsDBNull(rsMain.Rows(0)("CorrectionDate").Value), DBNull.Value, rsMain.Rows(0)("CorrectionDate").Value)
-            CorrectionRemark = IIf(IsDBNull(rsMain.Rows(0)("CorrectionRemark").Value), "", rsMain.Rows(0)("CorrectionRemark").Value)
-            Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised").Value), 0, rsMain.Rows(0)("Authorised").Value)
+            TDSNo = IIf(IsDBNull(rsMain.Rows(0)("TDSNo")), 0, rsMain.Rows(0)("TDSNo"))
+            TDSRate = IIf(IsDBNull(rsMain.Rows(0)("TDSRate")), 0, rsMain.Rows(0)("TDSRate"))
+            StartingDate = IIf(IsDBNull(rsMain.Rows(0)("StartingDate")), DBNull.Value, rsMain.Rows(0)("StartingDate"))
+            EndingDate = IIf(IsDBNull(rsMain.Rows(0)("EndingDate")), DBNull.Value, rsMain.Rows(0)("EndingDate"))
+            MinTDSRate = IIf(IsDBNull(rsMain.Rows(0)("MinRate")), 0, rsMain.Rows(0)("MinRate"))
+            MaxTDSRate = IIf(IsDBNull(rsMain.Rows(0)("MaxRate")), 0, rsMain.Rows(0)("MaxRate"))
+            EffectiveDate = IIf(IsDBNull(rsMain.Rows(0)("EffectiveDate")), DBNull.Value, rsMain.Rows(0)("EffectiveDate"))
+            ClearDate = IIf(IsDBNull(rsMain.Rows(0)("ClearDate")), DBNull.Value, rsMain.Rows(0)("ClearDate"))
+            CreateDate = IIf(IsDBNull(rsMain.Rows(0)("CreateDate")), DBNull.Value, rsMain.Rows(0)("CreateDate"))
+            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Operator")), 0, rsMain.Rows(0)("Operator"))
+            Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor")), 0, rsMain.Rows(0)("Supervisor"))
+            Remarks = IIf(IsDBNull(rsMain.Rows(0)("Remarks")), "", rsMain.Rows(0)("Remarks"))
+            CorrectionOperator = IIf(IsDBNull(rsMain.Rows(0)("CorrectionOperator")), 0, rsMain.Rows(0)("CorrectionOperator"))
+            CorrectionSupervisor = IIf(IsDBNull(rsMain.Rows(0)("CorrectionSupervisor")), 0, rsMain.Rows(0)("CorrectionSupervisor"))
+            CorrectionDate = IIf(IsDBNull(rsMain.Rows(0)("CorrectionDate")), DBNull.Value, rsMain.Rows(0)("CorrectionDate"))
+            CorrectionRemark = IIf(IsDBNull(rsMain.Rows(0)("CorrectionRemark")), "", rsMain.Rows(0)("CorrectionRemark"))
+            Authorised = IIf(IsDBNull(rsMain.Rows(0)("Authorised")), 0, rsMain.Rows(0)("Authorised"))
         Catch exc As Exception
             ' Error Routine
             Throw LANVOVEXError(exc, "FillProperties", g_modName)
@@ -212,27 +212,27 @@ Partial Public Class bTDSRatePattern
             ' FillRs always writes to the first row of rsMain, whether that row was loaded or just
             ' added.
             dr = rsMain.Rows(0)
-            dr("TDSNo").Value = TDSNo
-            dr("TDSRate").Value = TDSRate
-            dr("StartingDate").Value = StartingDate
-            dr("EndingDate").Value = EndingDate
+            dr("TDSNo") = TDSNo
+            dr("TDSRate") = TDSRate
+            dr("StartingDate") = StartingDate
+            dr("EndingDate") = EndingDate
             ' Only dates that are Nothing become NULL. StartingDate and EndingDate are written as
             ' they stand.
-            dr("EffectiveDate").Value = IIf(IsNothing(EffectiveDate), DBNull.Value, EffectiveDate)
-            dr("MinRate").Value = MinTDSRate
-            dr("MaxRate").Value = MaxTDSRate
-            dr("ClearDate").Value = IIf(IsNothing(ClearDate), DBNull.Value, ClearDate)
-            dr("CreateDate").Value = IIf(IsNothing(CreateDate), DBNull.Value, CreateDate)
+            dr("EffectiveDate") = IIf(IsNothing(EffectiveDate), DBNull.Value, EffectiveDate)
+            dr("MinRate") = MinTDSRate
+            dr("MaxRate") = MaxTDSRate
+            dr("ClearDate") = IIf(IsNothing(ClearDate), DBNull.Value, ClearDate)
+            dr("CreateDate") = IIf(IsNothing(CreateDate), DBNull.Value, CreateDate)
             ' Zero ids and empty strings are saved as NULL. FillProperties turns NULL back into 0
             ' or "", so values survive a save and reload unchanged.
-            dr("Operator").Value = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
-            dr("Supervisor").Value = IIf(Supervisor = 0, DBNull.Value, Supervisor)
-            dr("Remarks").Value = IIf(Remarks = "", DBNull.Value, Remarks)
-            dr("CorrectionOperator").Value = IIf(CorrectionOperator = 0, DBNull.Value, CorrectionOperator)
-            dr("CorrectionSupervisor").Value = IIf(CorrectionSupervisor = 0, DBNull.Value, CorrectionSupervisor)
-            dr("CorrectionDate").Value = IIf(IsNothing(CorrectionDate), DBNull.Value, CorrectionDate)
-            dr("CorrectionRemark").Value = IIf(CorrectionRemark = "", DBNull.Value, CorrectionRemark)
-            dr("Authorised").Value = Authorised
+            dr("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
+            dr("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
+            dr("Remarks") = IIf(Remarks = "", DBNull.Value, Remarks)
+            dr("CorrectionOperator") = IIf(CorrectionOperator = 0, DBNull.Value, CorrectionOperator)
+            dr("CorrectionSupervisor") = IIf(CorrectionSupervisor = 0, DBNull.Value, CorrectionSupervisor)
+            dr("CorrectionDate") = IIf(IsNothing(CorrectionDate), DBNull.Value, CorrectionDate)
+            dr("CorrectionRemark") = IIf(CorrectionRemark = "", DBNull.Value, CorrectionRemark)
+            dr("Authorised") = Authorised
 
         Catch exc As Exception
             ' Error Routine
@@ -315,7 +315,7 @@ Partial Public Class bTDSRatePattern
                 ' The current rate is closed on the day before the new one takes effect, so the
                 ' two periods never overlap; an effective date of 01-Apr-2024 gives an ending date
                 ' of 31-Mar-2024.
-                rsInstance.Rows(0)("EndingDate").Value = DateAdd(DateInterval.Day, -1, CDate(vEffectiveFrom))
+                rsInstance.Rows(0)("EndingDate") = DateAdd(DateInterval.Day, -1, CDate(vEffectiveFrom))
                 If objData.InsertUpdateRecord(rsInstance) Then
                     ' Setting this flag makes InsertUpdateRecord keep the StartingDate already on
                     ' this object instead of replacing it with the head office working date. The
