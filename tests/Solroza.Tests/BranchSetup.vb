@@ -26,11 +26,11 @@ Friend Module BranchSetup
         Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' An authorised customer with a passed account of the type at the branch.
-    Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10) As Double
+    ' An authorised customer (of the income tax code) with a passed account of the type at the branch.
+    Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10, Optional ByVal itCode As Short = 0) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1, .ITCode = itCode}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Dim ac As New bAccounts

@@ -1,0 +1,122 @@
+-- TDS and income tax on deposit interest (J24). Plain SQL Server DDL; columns and types as the data
+-- classes (dTDSRatePattern, dITAXPattern, dTDSExemption, dTDSMaster) and the business classes name
+-- them. Batches are split on lines holding just GO.
+
+-- TDS rate patterns (bTDSRatePattern), one row a pattern and starting date.
+CREATE TABLE TDSRatePattern (
+  TDSNo smallint NOT NULL,
+  TDSRate money,
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  MinRate money,
+  MaxRate money,
+  ClearDate datetime,
+  CreateDate datetime,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(200),
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionDate datetime,
+  CorrectionRemark varchar(200),
+  Authorised smallint,
+  PRIMARY KEY (TDSNo, StartingDate)
+)
+GO
+
+-- Income tax patterns (bITaxPattern): the rate and the yearly interest limit above which TDS is due
+-- (dITAXPattern.GetRateAndLimit for a customer's ITCode).
+CREATE TABLE ITAXRatePattern (
+  ITAXNo smallint NOT NULL,
+  ITAXRate money,
+  Limit money,
+  Description varchar(100),
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  MinRate money,
+  MaxRate money,
+  ClearDate datetime,
+  CreateDate datetime,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(200),
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionDate datetime,
+  CorrectionRemark varchar(200),
+  Authorised smallint,
+  PRIMARY KEY (ITAXNo, StartingDate)
+)
+GO
+
+-- Customers exempted from TDS (15G/15H; bTDSExemption, Auto numbered by dTDSExemption).
+CREATE TABLE TDSExemption (
+  Auto int NOT NULL,
+  CustomerNumber int,
+  AcNo numeric(18,0),
+  DepositNo smallint,
+  IsFifteenHRec smallint,
+  FifteenHRecDate datetime,
+  IsExmpted smallint,
+  ExemptionReason varchar(200),
+  Remarks varchar(200),
+  Operator int,
+  Supervisor int,
+  Status int,
+  IsAuthorised tinyint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- TDS deducted on a deposit's interest (bTDSMaster; Auto numbered by dTDSMaster).
+CREATE TABLE TDSMaster (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  TrnDate datetime,
+  ProvisionDate datetime,
+  DepositAmount money,
+  DepositDate datetime,
+  InterestRate money,
+  InterestAmount money,
+  ITCode smallint,
+  TaxRate money,
+  TDSAmount money,
+  TDSMaturityAmount money,
+  Operator int,
+  Supervisor int,
+  PaymentDate datetime,
+  PaymentBank varchar(100),
+  PaymentBranch varchar(100),
+  PaymentRemark varchar(200),
+  PaymentOperator int,
+  PaymentSupervisor int,
+  PaymentMode smallint,
+  GovPayNode int,
+  ReversalDate datetime,
+  ReversalAcno numeric(18,0),
+  ReversalRemark varchar(200),
+  ReversalOperator int,
+  ReversalSupervisor int,
+  OldReversalInd smallint,
+  ReversalInd smallint,
+  ReversalTRNType smallint,
+  CustNo int,
+  Accounting smallint,
+  Authorised smallint,
+  DailyAuto int,
+  CurrencyCode varchar(10),
+  CurrencyAmount money,
+  CurrencyRate float,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- A term deposit scheme on which TDS is calculated (no job enters account types): base type 6 is the
+-- one bTDSExemption.IsValidForExemption looks for among a customer's accounts.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS) VALUES
+  (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1)
+GO

@@ -1,0 +1,85 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J24 TDS on deposit interest, run as the client runs it on the SQL Server stand-in: a TDS rate
+' pattern and an income tax pattern (10% above 10000 a year) passed; two customers of that tax code
+' with term deposits on which TDS is calculated: 12000 of interest is over the limit and TDS of 10%
+' is entered for it, 8000 is not; once the first customer's exemption (15G) is entered and passed, no
+' TDS is due on the same interest.
+Public Class TdsJobTests
+
+    Private Const Br As Integer = 1024
+    Private Const DepositType As Short = 24
+    Private Const TaxCode As Short = 24
+
+    <Fact>
+    Public Sub TdsIsDueAboveTheLimitUntilTheCustomerIsExempted()
+        Client.Run(AddressOf TdsScenario)
+    End Sub
+
+    Private Shared Sub TdsScenario()
+        FourDigitBranch(Br, "J24 BRANCH")
+        RatePatterns()
+        Dim fd As Double = OpenAccountAt(Br, "J24 DEPOSITOR ONE", DepositType, TaxCode)
+        Dim small As Double = OpenAccountAt(Br, "J24 DEPOSITOR TWO", DepositType, TaxCode)
+        Dim cust As Integer = Customer(fd)
+
+        Dim interest As New bFDInterest With {.IntDate = WorkingDate}
+        Dim rate As Single
+        Assert.True(interest.IsTDSApplicable(fd, 12000D, rate))
+        Assert.Equal(10.0F, rate)
+        Assert.False(interest.IsTDSApplicable(small, 8000D, rate))
+        Dim tds As New bTDSMaster With {.BranchCode = Br, .AcNo = fd, .CustNo = cust, .ITCode = TaxCode, .TrnDate = WorkingDate,
+            .InterestAmount = 12000D, .TaxRate = CDec(rate), .TDSAmount = 12000D * CDec(rate) / 100, .Operator_Renamed = 1,
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 1200D, .ReversalInd = 1, .Accounting = 1}
+        Assert.True(tds.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim entered As DataTable = New bTDSMaster().GetListForTDSQry(fd, 0)
+        Assert.Equal(1, entered.Rows.Count)
+        Assert.Equal(1200D, CDec(entered.Rows(0)("TDSAmount")))
+
+        ' A customer with no term deposit can't be exempted: the code's own message.
+        Dim saver As Integer = Customer(OpenAccountAt(Br, "J24 SAVER"))
+        Dim bad As New bTDSExemption With {.CustomerNumber = saver, .IsExmpted = 1, .ExemptionReason = "FORM 15G", .Operator_Renamed = 1}
+        Assert.False(bad.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0196") & "|", bad.ErrorStr)
+
+        Dim exempt As New bTDSExemption With {.CustomerNumber = cust, .AcNo = fd, .IsExmpted = 1, .ExemptionReason = "FORM 15G", .Operator_Renamed = 1}
+        Assert.True(exempt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), exempt.ErrorStr)
+        Assert.True(exempt.GetRecord(cust))
+        Assert.True(New bTDSExemption().PassReject(2, exempt.Auto_Renamed, EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.False(interest.IsTDSApplicable(fd, 12000D, rate))
+        Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
+    End Sub
+
+    ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
+    ' and passed; the tax pattern runs to the end of the financial year (its entry ends it at the
+    ' code's default end date, so it is corrected as the client's edit screen does). Once.
+    Private Shared Sub RatePatterns()
+        If Not New bTDSRatePattern().GetRecord(TaxCode, WorkingDate) Then
+            Dim tp As New bTDSRatePattern With {.TDSNo = TaxCode, .TDSRate = 10, .MinTDSRate = 10, .MaxTDSRate = 10, .Operator_Renamed = 1, .Remarks = "J24"}
+            Assert.True(tp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(New bTDSRatePattern().PassReject(2, TaxCode, tp.StartingDate, EnumClass.TransactionPassRejectEnum.Pass))
+        End If
+        Dim passed As New bTDSRatePattern
+        Assert.True(passed.GetRecord(TaxCode, WorkingDate))
+        Assert.Equal(1S, passed.Authorised)
+
+        Dim it As New bITaxPattern
+        If it.GetRecord(TaxCode, WorkingDate) Then Return
+        it = New bITaxPattern With {.ITAXNo = TaxCode, .ITAXRate = 10, .Limit = 10000D, .StartingDate = WorkingDate,
+            .Description = "J24 INCOME TAX", .Operator_Renamed = 1, .Remarks = "J24", .CorrectionRemark = ""}
+        Assert.True(it.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(it.GetRecord(TaxCode, WorkingDate))
+        it.EndingDate = #3/31/2027#
+        Assert.True(it.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(New bITaxPattern().PassReject(2, TaxCode, WorkingDate, EnumClass.TransactionPassRejectEnum.Pass))
+    End Sub
+
+    Private Shared Function Customer(ByVal acno As Double) As Integer
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(acno))
+        Return ac.CustomerNumber
+    End Function
+
+End Class
