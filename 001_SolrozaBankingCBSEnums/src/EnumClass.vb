@@ -3081,7 +3081,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum LC_Module_Type
-        Amendment
+        Amendment = 1
         Cancellation
         Retirement
         LC
@@ -3090,8 +3090,8 @@ Public Class EnumClass
         AmdBook
         CanBook
         RetBook
-        LC_Account_Open
-        Payment
+        LC_Account_Open = 0
+        Payment = 10
     End Enum
 
     Public Enum LiberalFlexibleEnum
