@@ -7,7 +7,7 @@ Imports System.IO
 ' Each scenario runs there through the business classes; a failure comes back as its text.
 Public NotInheritable Class Client
 
-    Private Shared dom As AppDomain
+    Private Shared ReadOnly doms As New Dictionary(Of String, AppDomain)
     Private Shared ReadOnly gate As New Object
 
     Public Class Runner
@@ -22,22 +22,23 @@ Public NotInheritable Class Client
         End Function
     End Class
 
-    Public Shared Sub Run(ByVal scenario As CrossAppDomainDelegate)
+    ' database: the stand-in's database the client logs in to (run.sh with CBS_DB creates another).
+    Public Shared Sub Run(ByVal scenario As CrossAppDomainDelegate, Optional ByVal database As String = "cbs")
         Dim sError As String
         SyncLock gate
-            If dom Is Nothing Then dom = Create()
-            sError = CType(dom.CreateInstanceAndUnwrap(GetType(Runner).Assembly.FullName, GetType(Runner).FullName), Runner).Invoke(scenario)
+            If Not doms.ContainsKey(database) Then doms(database) = Create(database)
+            sError = CType(doms(database).CreateInstanceAndUnwrap(GetType(Runner).Assembly.FullName, GetType(Runner).FullName), Runner).Invoke(scenario)
         End SyncLock
         If sError IsNot Nothing Then Throw New Xunit.Sdk.XunitException(sError)
     End Sub
 
-    Private Shared Function Create() As AppDomain
+    Private Shared Function Create(ByVal database As String) As AppDomain
         Dim sPort As String = If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433")
         Dim sDir As String = Path.Combine(Path.GetTempPath(), "cbsclient" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(sDir)
         ' Saved as frmDBConn.btnSave_Click saves it for Core Banking.
         Dim sFile As String = sDir & "\cbsdbconn.txt"
-        File.WriteAllBytes(sFile, System.Text.Encoding.Unicode.GetBytes("Server=127.0.0.1," & sPort & ";database=cbs;User ID=cbsuser;Password= cbs#2026;Pooling=True;Max Pool Size=200;Application Name=iCBSNET"))
+        File.WriteAllBytes(sFile, System.Text.Encoding.Unicode.GetBytes("Server=127.0.0.1," & sPort & ";database=" & database & ";User ID=cbsuser;Password= cbs#2026;Pooling=True;Max Pool Size=200;Application Name=iCBSNET"))
         Call New Solroza.General.clsFunctions().EncryptFile(sFile)
         Dim sConfig As String = Path.Combine(sDir, "client.config")
         Call <configuration><appSettings>

@@ -6,7 +6,7 @@ Imports Solroza.Banking.CBS.Enums
 ' stand-in with the database folder's starting data (bank and branch 1 working on 14-Dec-2026).
 ' The day end runs on a branch of its own (26) with two transfer batches, one left unpassed; the
 ' day begin moves the whole bank past a holiday on 15-Dec, so that scenario puts the bank and the
-' branches back on 14-Dec, open, when it ends.
+' branches back on 14-Dec, open, when it ends, on the database of its own it runs on.
 Public Class DayEndJobTests
 
     Private Const Branch As Integer = 26
@@ -47,9 +47,11 @@ Public Class DayEndJobTests
         End Try
     End Sub
 
-    <Fact(Skip:="DayBegin works on the whole bank: it moves the day's vouchers to the month table and every branch to the next date, which the other job tests sharing the database do not survive. Without this Skip it passes alone on a new database (--filter DayEndJobTests)")>
+    ' The day begin works on the whole bank (the day's vouchers to the month table, every branch to
+    ' the next date), so it runs on a database of its own that no other test shares (.ci/run).
+    <Fact>
     Public Sub TheDayBeginsOnTheNextWorkingDayAndTheOldDateIsClosed()
-        Client.Run(AddressOf DayBeginScenario)
+        Client.Run(AddressOf DayBeginScenario, "cbsdaybegin")
     End Sub
 
     Private Shared Sub DayBeginScenario()
