@@ -230,7 +230,7 @@ Public Class bBrGradeAcTypeCharges
         Dim dBrGrAcTypeChgs As dBrGradeAcTypeCharges
         Try
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
-            rsMain = dBrGrAcTypeChgs.GetRecord(pBrGradeId, pAcType, pChargesNo, ErrorStr)
+            rsMain = dBrGrAcTypeChgs.GetRecord(pBrGradeId, pAcType, pChargesNo)
             ' Any non-zero row count counts as found. When nothing matches, rsMain is still
             ' replaced but the properties keep their earlier values.
             If rsMain.Rows.Count Then
@@ -248,7 +248,7 @@ Public Class bBrGradeAcTypeCharges
         Dim dBrGrAcTypeChgs As dBrGradeAcTypeCharges
         Try
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
-            rsMain = dBrGrAcTypeChgs.GetRecordForBrGradeAcType(pBrGradeId, pAcType, ErrorStr)
+            rsMain = dBrGrAcTypeChgs.GetRecordForBrGradeAcType(pBrGradeId, pAcType)
             ' When several charges match the grade and type, only the first row returned feeds the
             ' properties.
             If rsMain.Rows.Count Then
@@ -285,7 +285,7 @@ Public Class bBrGradeAcTypeCharges
                 rsMain = New DataTable
                 ' rsMain becomes whatever this fetch returns. Only those rows plus the rsDetail
                 ' rows reach the second save.
-                rsMain = dBrGrAcTypeChgs.GetRecord(999, 999, 999, ErrorStr)
+                rsMain = dBrGrAcTypeChgs.GetRecord(999, 999, 999)
             End If
 
             If Not rsMain Is Nothing And UpdateMode = EnumClass.DataUpdateEnum.Update Then
