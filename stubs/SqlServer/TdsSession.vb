@@ -51,6 +51,7 @@ Partial Friend Class TdsSession
             Dim len = (CInt(hdr(2)) << 8) Or hdr(3)
             Dim body = ReadExact(len - 8)
             If body Is Nothing Then Return Nothing
+            If hdr(0) = 6 AndAlso m IsNot Nothing Then m = Nothing : ms.SetLength(0)   ' an ATTENTION ends a part-sent request: that is dropped
             If m Is Nothing Then m = New Message With {.Type = hdr(0), .Status = hdr(1)}
             ms.Write(body, 0, body.Length)
             If (hdr(1) And 1) <> 0 Then Exit Do
