@@ -34,7 +34,10 @@ CREATE TABLE TrfBatchInComplete (
 GO
 IF OBJECT_ID('StandingInstruction') IS NULL
 CREATE TABLE StandingInstruction (
+  Code int,
   BranchCode int,
+  DebitAcNo numeric(18,0),
+  CreditAcNo numeric(18,0),
   Authorised tinyint,
   Indicator smallint
 )
@@ -50,6 +53,10 @@ GO
 IF OBJECT_ID('OCC') IS NULL
 CREATE TABLE OCC (
   BranchCode int,
+  AcNo numeric(18,0),
+  Type smallint,
+  OCCNo int,
+  Year smallint,
   Status tinyint,
   EntryAuthorised tinyint,
   IsPurchased tinyint,
@@ -59,6 +66,10 @@ GO
 IF OBJECT_ID('OBC') IS NULL
 CREATE TABLE OBC (
   BranchCode int,
+  AcNo numeric(18,0),
+  Type smallint,
+  OBCNo int,
+  Year smallint,
   Status tinyint,
   EntryAuthorised tinyint,
   IsPurchased tinyint,

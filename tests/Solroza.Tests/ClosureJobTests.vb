@@ -1,0 +1,108 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J25 account closure, run as the client runs it on the SQL Server stand-in: two SB accounts of
+' branch 1, each credited 1000 from a GL head; the first closed by cash, the second by transfer to
+' the head (a transfer to itself refused), each closing passed by the checker: status closed and
+' balance 0.
+Public Class ClosureJobTests
+
+    Private Const Head As Double = 9999001002501
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+
+    <Fact>
+    Public Sub SbAccountsAreClosedByCashAndByTransferAndPassed()
+        Client.Run(AddressOf ClosureScenario)
+    End Sub
+
+    Private Shared Sub ClosureScenario()
+        CreatePostingProcedures()
+        OpenHeadOffice()
+        OpenHead(Head, "J25 CLOSING SETTLEMENTS")
+        SetPassingLimit(9, 100000D)
+        Dim supervisor As Integer = Checker()
+        Dim byCash As Double = OpenSb("KAVYA NAIR", supervisor)
+        Dim byTransfer As Double = OpenSb("ARJUN NAIR", supervisor)
+
+        ' Closed by cash (settlement code 1, cash debit of the balance) with the charges the code computes.
+        Dim cash As bAcClosing = Closing(byCash)
+        Assert.True(cash.MarkAcAsClose(1, 1, 0, 1000D - cash.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, ""), cash.ErrorStr)
+
+        ' Closed by transfer (code 3: the head credited); the account itself as the transfer account is refused.
+        Dim self As bAcClosing = Closing(byTransfer)
+        Assert.False(self.MarkAcAsClose(1, 3, byTransfer, 1000D, 0, WorkingDate, 1, False, 1, 0, False, ""))
+        Assert.Equal(self.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0132") & "|", self.ErrorStr)
+        Dim trf As bAcClosing = Closing(byTransfer)
+        Assert.True(trf.MarkAcAsClose(1, 3, Head, 1000D - trf.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), trf.ErrorStr)
+
+        For Each acno As Double In {byCash, byTransfer}
+            Dim pass As New bAcClosing
+            Assert.True(pass.PassReject(supervisor, acno, EnumClass.TransactionPassRejectEnum.Pass, 3), pass.ErrorStr)
+            Dim closed As New bAccounts
+            Assert.True(closed.GetRecord(acno))
+            Assert.Equal(EnumClass.AccountStatusEnum.AccountClosed, closed.Status)
+            Assert.Equal(1S, closed.IsClosingAuthorised)
+            Assert.Equal(0D, closed.AccountMaster.ClearBalance)
+        Next
+    End Sub
+
+    ' Branch 9999, the head office, whose working date the closing's pass posts on (FetchWorkingDate(0)):
+    ' a copy of branch 1 under its code.
+    Private Shared Sub OpenHeadOffice()
+        Dim br As New bBranchMaster
+        If br.GetRecord(9999) Then Return
+        Assert.True(br.GetRecord(1))
+        br.Code = 9999
+        br.Name = "HEAD OFFICE"
+        br.AlphaCode = "HO"
+        Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' A closing request as the client fills it: the account, the working date and the charges.
+    Private Shared Function Closing(ByVal acno As Double) As bAcClosing
+        Dim c As New bAcClosing With {.Acno = acno, .CloseDate = WorkingDate, .ClosingBranch = 1}
+        c.ClosingCharges = c.GetAcClosingCharges(acno)
+        Assert.True(c.IsAcClosable(), c.ErrorStr)
+        Return c
+    End Function
+
+    ' An authorised customer with an SB account (type 10) passed by the checker, credited 1000 from the head.
+    Private Shared Function OpenSb(ByVal name As String, ByVal supervisor As Integer) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = no : ac.Name = name : ac.AllowAccessFromOtherBranch = 1
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+
+        Dim dr As bDailyTransactions = Voucher(Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(ac.AcNo, EnumClass.TransactionNatureEnum.Credit, 1000D)
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Return ac.AcNo
+    End Function
+
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J25 TRANSFER", .OperatorID = 1, .EntryNode = 3}
+    End Function
+
+End Class
