@@ -243,8 +243,8 @@ Public Class bLockerParameter
 
         Try
             objData = New CBSData.dLockerParameter
-            '************ Load the Record in case of update/delete ****************
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Update Then
+            '************ Load the table and add the new row in case of insert ****************
+            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 Me.GetRecord()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
