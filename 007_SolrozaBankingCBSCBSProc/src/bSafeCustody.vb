@@ -357,7 +357,7 @@ Public Class bSafeCustody
         Row("ContentType") = IIf(Me.ContentType = 0, DBNull.Value, Me.ContentType)
         Row("ContentQty") = IIf(Me.ContentQty = 0, DBNull.Value, Me.ContentQty)
         Row("ContentDescr") = IIf(Me.ContentDescr = "", DBNull.Value, Me.ContentDescr)
-        Row("ChargesPattern") = IIf(Me.ChargesPattern = 0, DBNull.Value, Me.ChargesPattern)
+        Row("ChargesPattern") = IIf(Me.ChargesPattern = "", DBNull.Value, Me.ChargesPattern)
         Row("ChargesSubPattern") = IIf(Me.ChargesSubPattern = "", DBNull.Value, Me.ChargesSubPattern)
         Row("Charges") = IIf(Me.Charges = 0, DBNull.Value, Me.Charges)
         Row("Remarks") = IIf(Me.Remarks = "", DBNull.Value, Me.Remarks)
@@ -793,7 +793,7 @@ Public Class bSafeCustody
     ''' record is not found, only " - " and the sub-pattern text remain. When neither record is
     ''' found, the result is "".
     ''' </summary>
-    Private Function GetChargesDescr(ByVal intChgId As Short) As String
+    Private Function GetChargesDescr(ByVal intChgId As String) As String
         Dim objChgMaster As bChargesMaster
         Dim objChgSubPattern As bChargesSubPattern
         Dim lstrChgDescr As String
