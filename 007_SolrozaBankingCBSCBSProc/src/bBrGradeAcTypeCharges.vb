@@ -230,7 +230,7 @@ Public Class bBrGradeAcTypeCharges
         Dim dBrGrAcTypeChgs As dBrGradeAcTypeCharges
         Try
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
-            rsMain = dBrGrAcTypeChgs.GetRecord(pBrGradeId, pAcType, pChargesNo, ErrorStr)
+            rsMain = dBrGrAcTypeChgs.GetRecord(pBrGradeId, pAcType, pChargesNo)
             ' Any non-zero row count counts as found. When nothing matches, rsMain is still
             ' replaced but the properties keep their earlier values.
             If rsMain.Rows.Count Then
@@ -491,7 +491,7 @@ Public Class bBrGradeAcTypeCharges
                 If .GetRecord(pAcNo, Nothing, 0, 0.0F, True, True) Then
                     pAcType = dAc.AcType
                     If bBrMaster.GetRecord(dAc.BranchCode) Then
-                        pBrGradeId = bBrMaster.BranchGrade
+                        pBrGradeId = Val(bBrMaster.BranchGrade)
                     End If
                 End If
             End With
