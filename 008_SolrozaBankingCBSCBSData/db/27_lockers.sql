@@ -1,0 +1,279 @@
+-- Lockers and safe custody (J27): locker parameters, lockers and their keys, locker accounts,
+-- operations, operation charges, the waiting list and safe-custody receipts. Plain SQL Server DDL;
+-- columns and types as the locker classes (007 bLocker*.vb, bSafeCustody.vb) and their data classes
+-- (008 dLocker*.vb, dSafeCustody.vb) read and write them. Batches are split on lines holding just GO.
+
+-- The locker account type: accounts of base type Locker (BaseTypeEnum.Locker = 81), which safe
+-- custody also takes.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
+  (60, 'INR', 81, 'SAFE DEPOSIT LOCKER', 'LK')
+GO
+-- Bank-wide locker parameters: one row (Auto 1) written by bLockerParameter.
+CREATE TABLE LockerParameter (
+  Auto int NOT NULL,
+  GLAccountNumber numeric(18,0),
+  PLAccountNumber numeric(18,0),
+  RentRoundOff smallint,
+  Swapkey smallint,
+  AllowedProposAmtCloAc smallint,
+  Nominee smallint,
+  AllowedRentReceiveCash smallint,
+  AllowAppropriation smallint,
+  AllowServiceTaxInput smallint,
+  NoOfFreeOpr smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Rent and terms per branch and locker type (bLockerBranchParameter).
+CREATE TABLE LockerBranchParameter (
+  BranchCode int NOT NULL,
+  LockerType varchar(10) NOT NULL,
+  LockerRent money,
+  Period smallint,
+  LastAccountNumber int,
+  LockerWithAlpha smallint,
+  DepsoitAmount money,
+  ServiceCode int,
+  ServicePatternNo int,
+  LockerRentForStaff money,
+  LockerSize varchar(20),
+  NoOfLocker numeric(10,0),
+  NoOfLockersRented numeric(10,0),
+  OprAllowWithoutRent smallint,
+  LockerRentFor3Years money,
+  GracePeriod int,
+  PenalRate numeric(9,4),
+  PenalPLAcNo numeric(18,0),
+  AllowedOperations smallint,
+  PenaltyAmount money,
+  LastAppropriationDate datetime,
+  PenaltyRateAppliedUpto datetime,
+  PRIMARY KEY (BranchCode, LockerType)
+)
+GO
+-- Lockers: the server numbers Auto (bLocker leaves it unset).
+CREATE TABLE Locker (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  LockerType varchar(10),
+  LockerNumber int,
+  Description varchar(100),
+  AllotedDate datetime,
+  PartyKey int,
+  BankKey int,
+  Status smallint,
+  Acno numeric(18,0),
+  LockerDate datetime,
+  Rent money,
+  RentPaid money,
+  RentPaidDate datetime,
+  RentDueDate datetime,
+  LastOperationDate datetime,
+  Period smallint,
+  Particulars varchar(100),
+  AppropriationAmount money,
+  AppropriationDate datetime,
+  Supervisor int,
+  Operator int,
+  Authorised smallint,
+  PhysicalDimension varchar(50),
+  AllotOperator int,
+  AllotSupervisor int,
+  AllotAuthorised smallint,
+  SurrOperator int,
+  SurrSupervisor int,
+  SurrAuthorised smallint,
+  LastAlertDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Locker keys: the server numbers Auto (dLockerKey numbers it only on Oracle).
+CREATE TABLE LockerKey (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  PartyKey int,
+  BankKey int,
+  Description varchar(100),
+  LockerType varchar(10),
+  LockerNumber int,
+  LockerAccount numeric(18,0),
+  LockerDate datetime,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- One row a locker account (bLockerAccount), keyed by its account number.
+CREATE TABLE LockerAccount (
+  Acno numeric(18,0) NOT NULL,
+  BranchCode int,
+  Particulars varchar(100),
+  OperationMode smallint,
+  Status smallint,
+  RefAcNo numeric(18,0),
+  RefDepNo smallint,
+  DepositAmount money,
+  Freezing smallint,
+  Password varchar(50),
+  LockerType varchar(10),
+  LockerNumber int,
+  Period smallint,
+  LockerRent money,
+  RentPaidDate datetime,
+  DueDate datetime,
+  LastOperationDate datetime,
+  LastOperationName varchar(100),
+  AppropriationAmount money,
+  AppropriationDate datetime,
+  Joint smallint,
+  ClosingDate datetime,
+  OprAllowWithoutRent smallint,
+  FreezUnFreezDate datetime,
+  FreezUnFreezReason varchar(200),
+  OldStatus smallint,
+  FreezeAutho smallint,
+  FreezeNode int,
+  FreezeOpr int,
+  FreezeSpr int,
+  FreezeAuthoNode int,
+  UNFreezeAutho smallint,
+  UNFreezeNode int,
+  UNFreezeOpr int,
+  UNFreezeSpr int,
+  UNFreezeAuthoNode int,
+  ExpiryDate datetime,
+  AdditionalOpr smallint,
+  PRIMARY KEY (Acno)
+)
+GO
+-- Visits to the locker room (bLockerOperation); dLockerOperation numbers Auto.
+CREATE TABLE LockerOperation (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  LockerType varchar(10),
+  LockerNumber int,
+  TrnDate datetime,
+  OperatedBy varchar(100),
+  InTime datetime,
+  OutTime datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Rent and extra-operation charges (bLockerOperationCharges); dLockerOperationCharges numbers Auto.
+CREATE TABLE LockerOperationCharges (
+  Auto int NOT NULL,
+  LockerAcno numeric(18,0),
+  LockerType varchar(10),
+  LockerNumber int,
+  DebitAcno numeric(18,0),
+  TrnDate datetime,
+  BranchCode int,
+  PatternNo varchar(10),
+  SubPatternNo varchar(10),
+  Amount money,
+  CrDr smallint,
+  TrnType int,
+  ChequeNumber int,
+  ChequeAlpha varchar(10),
+  ChequeDate datetime,
+  AdditionalOpr smallint,
+  Particulars varchar(200),
+  Authorised smallint,
+  Status smallint,
+  OperatorId int,
+  EntryTime datetime,
+  EntryNode int,
+  Supervisor int,
+  AuthoNode int,
+  AuthoTime datetime,
+  DailyTrnDate datetime,
+  DailyTrnAuto int,
+  DailyTrnScollId int,
+  DailyTrnTDBatchId int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The waiting list (bLockerWaiting), numbered per branch by dLockerWaiting.
+CREATE TABLE LockerWaiting (
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  EnterDate datetime,
+  IsCustomer smallint,
+  TypeOfLocker varchar(10),
+  requireUpTo datetime,
+  AllocationStatus smallint,
+  CustNo int,
+  Name varchar(100),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  CityCode int,
+  Pin varchar(10),
+  Mobile varchar(20),
+  rPhone varchar(20),
+  oPhone varchar(20),
+  fax varchar(20),
+  eMail varchar(100),
+  allocateOn datetime,
+  LockerAcNo int,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO
+-- Safe-custody receipts (bSafeCustody), numbered per branch by dSafeCustody.
+CREATE TABLE SafeCustody (
+  BranchCode int NOT NULL,
+  ReceiptNo int NOT NULL,
+  ReceiptDate datetime,
+  Acno numeric(18,0),
+  ContentType smallint,
+  ContentQty int,
+  ContentDescr varchar(200),
+  ChargesPattern varchar(10),
+  ChargesSubPattern varchar(10),
+  Charges money,
+  Remarks varchar(200),
+  Supervisor1 int,
+  Supervisor2 int,
+  Authorised smallint,
+  Operator int,
+  Supervisor int,
+  Delivered smallint,
+  DeliveryDate datetime,
+  DeliveredQty int,
+  DeliveryRemarks varchar(200),
+  DelAuthorised smallint,
+  DelSupervisor1 int,
+  DelSupervisor2 int,
+  DelOperator int,
+  DelSupervisor int,
+  DeliveredTo varchar(100),
+  ServiceTaxVoucherInfo varchar(500),
+  SysCalcCharges money,
+  PRIMARY KEY (BranchCode, ReceiptNo)
+)
+GO
+-- The charge heads (bChargesMaster); a safe-custody receipt reads its charge's description. No row
+-- is needed: without one the receipt carries no charge description.
+IF OBJECT_ID('ChargesMaster') IS NULL
+CREATE TABLE ChargesMaster (
+  ChargesNo int NOT NULL,
+  Description varchar(100),
+  GroupCode int,
+  IsApplicable smallint,
+  IsPeriodical smallint,
+  FreeMonthsForChg smallint,
+  CorrectionNotAllowed smallint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  IsAuthorised smallint,
+  AuthorisationDate datetime,
+  PRIMARY KEY (ChargesNo)
+)
+GO

@@ -1,0 +1,126 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J27 lockers and safe custody, run as the client runs it on the SQL Server stand-in (branch 1 working
+' on 14-Dec-2026): the bank's locker parameters and branch 1's rent for locker type J27 (entered once);
+' two lockers with their keys entered and passed; two customers each with a locker account (type 60)
+' to whom a locker is allotted and the allotment passed; a visit to the locker room with the wrong and
+' then the right password; a waiting-list entry; an item taken in safe custody and passed.
+Public Class LockerJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const LockerType As String = "J27"
+
+    <Fact>
+    Public Sub LockersAreAllottedOperatedAndAnItemIsTakenInSafeCustody()
+        Client.Run(AddressOf LockerScenario)
+    End Sub
+
+    Private Shared Sub LockerScenario()
+        Dim checker As Integer = ClientSetup.Checker()
+        SetLockerParameters()
+        For Each name As String In {"MEERA JOSHI", "ARJUN RAO"}
+            Dim acno As Double = OpenLockerAccount(name, checker)
+            Dim lockerNo As Integer = NewLocker(checker)
+            Dim la As New bLockerAccount
+            Assert.True(la.AllotLocker(1, acno, LockerType, CShort(lockerNo), 1200D, 12, 1, WorkingDate, WorkingDate.AddYears(1)), la.ErrorStr)
+            Assert.True(la.PassLockerAllotment(1, acno, checker), la.ErrorStr)
+            Dim locker As New bLocker
+            Assert.True(locker.GetRecord(1, LockerType, lockerNo, bLocker.eLockerStatus.eOccupied))
+            Assert.Equal(acno, locker.Acno)
+            Assert.Equal(1S, locker.AllotAuthorised)
+            Assert.True(la.GetRecord(acno))
+            Assert.Equal(CShort(bLockerAccount.eLockerAcStatus.eAlloted), la.Status)
+            Assert.Equal(lockerNo, la.LockerNumber)
+
+            ' A visit to the locker room: the wrong password is refused, the right one recorded.
+            Dim visit As New bLockerOperation With {.BranchCode = 1, .Acno = acno, .LockerType = LockerType, .LockerNumber = lockerNo,
+                .TrnDate = WorkingDate, .InTime = WorkingDate.AddHours(11), .OperatedBy = name, .Operator_Renamed = 1, .strPassword = "WRONG"}
+            Assert.False(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.Equal(visit.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1068") & "|", visit.ErrorStr)
+            visit.strPassword = "J27KEY"
+            Assert.True(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.Equal(1, visit.GetList(1, acno).Rows.Count)
+        Next
+
+        ' A waiting-list entry for the same type, numbered after the branch's last one.
+        Dim entry As Integer = 1
+        Do While New bLockerWaiting().GetRecord(1, entry) : entry += 1 : Loop
+        Dim wait As New bLockerWaiting With {.BranchCode = 1, .EnterDate = WorkingDate, .IsCustomer = 0, .TypeOfLocker = LockerType,
+            .requireUpTo = WorkingDate.AddMonths(3), .Name = "KIRAN DESAI", .CityCode = 1, .Mobile = "9800000027", .allocateOn = WorkingDate.AddMonths(3)}
+        Assert.True(wait.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim listed As New bLockerWaiting
+        Assert.True(listed.GetRecord(1, entry))
+        Assert.Equal("KIRAN DESAI", listed.Name)
+
+        ' An item in safe custody on a locker account, received under two officers and passed.
+        Dim custody As New bSafeCustody With {.BranchCode = 1, .ReceiptDate = WorkingDate, .AcNo = OpenLockerAccount("NIRMAL SETH", checker),
+            .ContentType = 1, .ContentQty = 2, .ContentDescr = "SEALED ENVELOPES", .Supervisor1 = 1, .Supervisor2 = checker, .Operator1 = 1}
+        Assert.True(custody.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), custody.ErrorStr)
+        Assert.True(New bSafeCustody().Pass(1, custody.ReceiptNo, checker, 3))
+        Dim kept As New bSafeCustody
+        Assert.True(kept.GetRecord(1, custody.ReceiptNo))
+        Assert.Equal(1S, CShort(kept.Authorised))
+        Assert.Equal(2, CInt(kept.ContentQty))
+    End Sub
+
+    ' The bank's locker parameters and branch 1's terms for type J27: the branch row is entered in the
+    ' bulk form without rent (a rent change writes history under a web session only), then its rent set.
+    Private Shared Sub SetLockerParameters()
+        Dim par As New bLockerParameter
+        If Not par.GetRecord() Then
+            par.RentRoundOff = 1 : par.NoOfFreeOpr = 12 : par.AllowedRentReceiveCash = 1
+            Assert.True(par.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim br As New bLockerBranchParameter
+        If Not br.GetRecord(1, LockerType) Then
+            br.LockerBrPara = "0^" & LockerType & "^12^1^0^0^0^MEDIUM^10^0^0|"
+            Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(br.GetRecord(1, LockerType))
+            br.LockerRent = 1200D
+            Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+    End Sub
+
+    ' The next free locker number of the type, entered with its party and bank keys and passed.
+    Private Shared Function NewLocker(ByVal checker As Integer) As Integer
+        Dim no As Integer = 1
+        Do While New bLocker().GetRecord(1, LockerType, no, bLocker.eLockerStatus.eVacant) OrElse
+                 New bLocker().GetRecord(1, LockerType, no, bLocker.eLockerStatus.eOccupied)
+            no += 1
+        Loop
+        Dim locker As New bLocker With {.BranchCode = 1, .LockerType = LockerType, .LockerNumber = no, .Description = "LOCKER " & no,
+            .PartyKey = 2700 + no, .BankKey = 2700 + no, .Rent = 1200D, .Period = 12, .Operator_Renamed = 1}
+        Assert.True(locker.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), locker.ErrorStr)
+        Dim pass As New bLocker With {.BranchCode = 1, .LockerType = LockerType, .LockerNumber = no, .Status = bLocker.eLockerStatus.eVacant, .Supervisor = checker}
+        Assert.True(pass.Pass(1), pass.ErrorStr)
+        Return no
+    End Function
+
+    ' An authorised customer with a passed locker account (type 60) and its locker-account row.
+    Private Shared Function OpenLockerAccount(ByVal name As String, ByVal checker As Integer) As Double
+        Dim no As Integer = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 60)
+        ac.AcNo = If(last = 0, 1060000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 60 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(60, "INR")
+        ac.CustomerNumber = no : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Dim la As New bLockerAccount With {.BranchCode = 1, .Acno = ac.AcNo, .Status = bLockerAccount.eLockerAcStatus.eOperative,
+            .OperationMode = 1, .Password = "J27KEY"}
+        Assert.True(la.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Return ac.AcNo
+    End Function
+
+End Class
