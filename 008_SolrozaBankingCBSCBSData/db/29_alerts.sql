@@ -1,0 +1,106 @@
+-- Alerts, AML and suspicious customers (J29): alert types, the alert pool the vouchers write to,
+-- the alert parameters per account type and account, and suspicious-customer marks. Plain SQL Server
+-- DDL; columns and types as bAlertMaster/bAlerts/bSuspiciousCustomer and their data classes
+-- (dALERTMaster, dAlerts, dSuspiciousCustomer, dDailytransactions.MarkEntryInAlertPoolNewPara) name
+-- them. Batches are split on lines holding just GO.
+
+-- Alert types with the addresses they go to (bAlertMaster); dALERTMaster numbers Auto.
+CREATE TABLE AlertMaster (
+  Auto int NOT NULL,
+  AlertType smallint,
+  eMailId varchar(100),
+  MobileNumber varchar(20),
+  EmailCC varchar(200),
+  eMailBCC varchar(200),
+  status smallint,
+  Opr int,
+  EntryNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The alert pool: one row an SMS/e-mail to send (bAlerts, dAlerts numbers Auto).
+CREATE TABLE Alerts (
+  Auto int NOT NULL,
+  AlertType smallint,
+  Acno numeric(18,0),
+  CustomerNumber int,
+  MobileNumber varchar(20),
+  ProviderId int,
+  email varchar(100),
+  emailAlert smallint,
+  MobileAlert smallint,
+  eBankingAlert smallint,
+  eBankingCount smallint,
+  EmailSubject varchar(200),
+  Message varchar(1000),
+  Priority smallint,
+  EntryDate datetime,
+  SMSSentDate datetime,
+  EmailSentDate datetime,
+  UserID int,
+  NodeID int,
+  ModuleID int,
+  VoucherType int,
+  VoucherTakeFrom int,
+  DailyAuto int,
+  BatchId int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Alert settings per account type and currency, and per account (a voucher's alert reads both).
+CREATE TABLE AcTypeAlertParameters (
+  AcType int NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  AlertCode smallint NOT NULL,
+  IsLive smallint,
+  TrnAmount money,
+  MarginDays int,
+  LastExecutedUpto datetime,
+  VIPOnly smallint,
+  MinBalance money,
+  EmailAlert smallint,
+  PRIMARY KEY (AcType, CurrencyCode, AlertCode)
+)
+GO
+CREATE TABLE AccountAlertParameters (
+  AcNo numeric(18,0) NOT NULL,
+  AlertCode smallint NOT NULL,
+  IsLive smallint,
+  TrnAmount money,
+  MinBalance money,
+  EmailAlert smallint,
+  PRIMARY KEY (AcNo, AlertCode)
+)
+GO
+CREATE TABLE CustomerAlertParameters (
+  CustId int NOT NULL,
+  AlertCode smallint NOT NULL,
+  LangCode smallint,
+  PRIMARY KEY (CustId, AlertCode)
+)
+GO
+-- Message templates per alert type and language (dCustomerAlerts.GetPushSMSString); none here, so
+-- the vouchers' own wording is used.
+CREATE TABLE AlertParametersNew (
+  AlertType smallint NOT NULL,
+  LangCode smallint,
+  Descr varchar(200),
+  AlertDescr varchar(1000)
+)
+GO
+-- Suspicious marks on customers (bSuspiciousCustomer); dSuspiciousCustomer numbers AutoId.
+CREATE TABLE SuspiciousCustomer (
+  autoid int NOT NULL,
+  Custno int,
+  branchcode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  EntryDate datetime,
+  Remarks varchar(500),
+  SuspDate datetime,
+  markind smallint,
+  PRIMARY KEY (autoid)
+)
+GO

@@ -1,0 +1,68 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J29 alerts, AML and suspicious customers, run as the client runs it on the SQL Server stand-in
+' (branch 1 working on 14-Dec-2026): the alert type for large transfer credits with the addresses it
+' goes to (entered once); two customers marked suspicious, listed for authorisation and passed, after
+' which the customer master carries the mark; the risk review amounts for one base type (entered once).
+Public Class AlertJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    ' The alert code a transfer credit carries (dDailytransactions.MarkEntryInAlertPoolNewPara).
+    Private Const TransferCreditAlert As Short = 48
+
+    <Fact>
+    Public Sub CustomersMarkedSuspiciousAreListedAndPassed()
+        Client.Run(AddressOf SuspiciousScenario)
+    End Sub
+
+    Private Shared Sub SuspiciousScenario()
+        Dim checker As Integer = ClientSetup.Checker()
+        Dim alertTypes As DataTable = New bAlertMaster().GetList()
+        If alertTypes.Select("AlertType=" & TransferCreditAlert).Length = 0 Then
+            Dim master As New bAlertMaster With {.AlertType = TransferCreditAlert, .eMailId = "aml@bank.example",
+                .MobileNumber = "9800000029", .opr = 1, .EntryNode = 3}
+            Assert.True(master.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim again As New bAlertMaster
+            Assert.True(again.GetRecord(master.Auto))
+            Assert.Equal("9800000029", again.MobileNumber)
+        End If
+
+        Dim marks As New List(Of Integer)
+        For Each name As String In {"RAVI KAPOOR", "SUNITA MEHRA"}
+            Dim no As Integer = New dCustomer().GetNextCustomerNo()
+            Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+                .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+            Dim mark As New bSuspiciousCustomer With {.Custno = no, .branchcode = 1, .OperatorID = 1, .EntryDate = WorkingDate,
+                .SuspDate = WorkingDate, .Remarks = "CASH DEPOSITS BELOW REPORTING LIMIT", .markind = 1}
+            Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.False(mark.IsSuspiciousCustomer(no))
+            marks.Add(mark.autoid)
+        Next
+
+        Dim pending As DataTable = New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1, 1, checker)
+        For Each autoid As Integer In marks
+            Assert.Single(pending.Select("autoid=" & autoid))
+            Dim pass As New bSuspiciousCustomer
+            Assert.True(pass.PassRejectForEntry(EnumClass.TransactionPassRejectEnum.Pass, checker, autoid, 1))
+            Assert.True(pass.IsSuspiciousCustomer(pass.Custno))
+        Next
+        Assert.Empty(New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1, 1, checker).Select("autoid in (" & String.Join(",", marks) & ")"))
+
+        ' Risk review amounts for INR accounts of one base type, read back as entered.
+        Dim risk As New bRiskCategoryParameters
+        If Not risk.GetRecord("INR", 17) Then
+            risk = New bRiskCategoryParameters With {.CurrencyCode = "INR", .BaseType = 17, .CrLowRiskAmount = 50000D,
+                .CrMediumRiskAmount = 200000D, .CrHighRiskAmount = 1000000D, .DrLowRiskAmount = 50000D, .DrMediumRiskAmount = 200000D,
+                .DrHighRiskAmount = 1000000D, .LowReviewMonths = 24, .MediumReviewMonths = 12, .HighReviewMonths = 6, .Operator_Renamed = 1}
+            risk.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
+            Assert.True(risk.GetRecord("INR", 17))
+        End If
+        Assert.Equal(200000D, risk.CrMediumRiskAmount)
+        Assert.Equal(6, risk.HighReviewMonths)
+    End Sub
+
+End Class
