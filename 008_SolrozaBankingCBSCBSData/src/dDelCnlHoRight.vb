@@ -6,14 +6,13 @@ Imports Solroza.Banking.CBS
 Public Class dDelCnlHoRight
     Inherits DataCommon
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dDelCnlHoRight"
-    Protected Const TableName As String = "DelCnlHoRight"
+    Protected Const TableName As String = "DelCnlHORights"
 
     Public Function GetRecord(Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
         Try
             Dim qry As String
             If sQuery.Trim = "" Then
-                ' The select template is looked up under DelCnlHORights, while the result is
-                ' loaded under TableName. With no sQuery, all rows are returned.
+                ' With no sQuery, all rows are returned.
                 qry = dbHelper.GetSelectQuery("DelCnlHORights")
             Else
                 qry = sQuery
