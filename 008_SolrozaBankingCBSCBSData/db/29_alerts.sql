@@ -76,7 +76,19 @@ CREATE TABLE CustomerAlertParameters (
   CustId int NOT NULL,
   AlertCode smallint NOT NULL,
   LangCode smallint,
+  IsLive smallint,
+  EmailAlert smallint,
   PRIMARY KEY (CustId, AlertCode)
+)
+GO
+-- Alert settings per customer base type and type (an ATM welcome message reads them).
+CREATE TABLE CustTypeAlertParameters (
+  CustomerBaseType smallint NOT NULL,
+  CustomerType smallint NOT NULL,
+  AlertCode smallint NOT NULL,
+  IsLive smallint,
+  EmailAlert smallint,
+  PRIMARY KEY (CustomerBaseType, CustomerType, AlertCode)
 )
 GO
 -- Message templates per alert type and language (dCustomerAlerts.GetPushSMSString); none here, so

@@ -1,0 +1,112 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J28 cards and delivery channels, run as the client runs it on the SQL Server stand-in (branch 1
+' working on 14-Dec-2026): the bank-wide channel rights (entered once, other-account transfers up to
+' 50000 at level 2); two customers with an SB account each ask for a debit card, the request is
+' authorised, the card bureau's answer entered and passed (the card is issued); each account gets
+' ATM and internet rights with a transfer limit within or over the bank's, and an internet-banking
+' user with its limits.
+Public Class CardJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const NewCard As Integer = 100
+    Private Const Institution As Long = 2801
+
+    <Fact>
+    Public Sub DebitCardsAreIssuedAndChannelLimitsFollowTheBanks()
+        Client.Run(AddressOf CardScenario)
+    End Sub
+
+    Private Shared Sub CardScenario()
+        Dim checker As Integer = ClientSetup.Checker()
+        Dim ho As New bDelCnlHoRights
+        If Not ho.GetRecord() Then
+            ho.ATM = 1 : ho.eBanking = 1 : ho.Trn2OtherAcs = 1 : ho.Trn2OtherLimit = 50000D : ho.Trn2OtherLevel = 2
+            Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+
+        For Each limit As Decimal In {20000D, 80000D}
+            Dim name As String = If(limit < 50000D, "ANIL VERMA", "REKHA PILLAI")
+            Dim cust As Integer
+            Dim acno As Long = OpenSb(name, checker, cust)
+
+            ' The card request, entered and authorised.
+            Dim req As New bCustomerCardRequest With {.BranchCode = 1, .CustNo = cust, .AcNo = acno, .RecordDate = WorkingDate,
+                .InstitutionNumber = Institution, .EmbossLine1 = name, .CardProdStatus = NewCard, .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
+            Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate))
+            req.Authorised = 1 : req.Supervisor = checker : req.AuthoNode = 3 : req.AuthorisedTime = WorkingDate
+            Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+
+            ' The bureau's answer names the card; passing it issues the card on the account.
+            Dim cardNo As Decimal = 4000000000000000D + acno
+            Dim resp As New bCustomerCardResponse With {.RecordDate = WorkingDate, .AccountNumber = acno, .BankAcNo = acno, .CardNumber = cardNo,
+                .EmbossLine1 = name, .ExpiryDate = WorkingDate.AddYears(5), .InstitutionNumber = Institution, .CardEvent = NewCard,
+                .IDNumber = req.Auto_Renamed, .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
+            Assert.True(resp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim own As New bCustomerCardResponse
+            Assert.False(own.PassReject(EnumClass.TransactionPassRejectEnum.Pass, resp.Auto_Renamed, 1, 3))
+            Assert.Equal(own.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0026") & "|", own.ErrorStr)
+            Dim pass As New bCustomerCardResponse
+            Assert.True(pass.PassReject(EnumClass.TransactionPassRejectEnum.Pass, resp.Auto_Renamed, checker, 3), pass.ErrorStr)
+            Dim card As New bCustomerCards
+            Assert.True(card.GetRecord(cardNo, acno))
+            Assert.Equal(acno, card.AcNo)
+            Assert.Equal(NewCard, card.CardProdStatus)
+            Assert.Equal(1S, card.RespAuthorised)
+
+            ' ATM and internet rights; the transfer limit granted is the account's, capped by the bank's.
+            Dim rights As New bDeliveryChannelRights With {.CustNo = cust, .Acno = acno, .ATM = 1, .eBanking = 1,
+                .Trn2OtherAcs = 1, .Trn2OtherLimit = limit, .Trn2OtherLevel = 1}
+            Assert.True(rights.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim granted As Decimal, level As Short
+            Dim check As New bDeliveryChannelRights
+            Assert.True(check.GetLimits(EnumClass.eDeliveryChannels.DelChnlATM, EnumClass.eDeliveryChnlOpts.TRN2OTHER, acno, 1, granted, level))
+            Assert.Equal(Math.Min(limit, 50000D), granted)
+            Assert.Equal(1S, level)
+            If limit > 50000D Then
+                Assert.Equal("|" & check.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0475"), check.WarningStr)
+            Else
+                Assert.Equal("", check.WarningStr)
+            End If
+
+            ' The internet-banking user and its limits on the account.
+            Dim userId As String = "J28U" & cust
+            Dim ib As New bIBUserMaster With {.UserId = userId, .CustID = cust, .AcNo = CStr(acno), .BranchCode = "1", .Name = name,
+                .UsrType = "P", .IsActive = "1", .PrimUser = "1", .EntryOperator = 1, .EntryDateTime = WorkingDate}
+            Assert.True(ib.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim lim As New bIBTrnLmtMaster With {.UserId = userId, .AcNo = CStr(acno), .TrnLimit1 = granted, .DayLimit1 = granted, .MonthLimit1 = granted * 10}
+            Assert.True(lim.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim user As New bIBUserMaster
+            Assert.True(user.GetRecord(userId))
+            Assert.Equal(name, user.Name)
+            Dim read As New bIBTrnLmtMaster
+            Assert.True(read.GetRecord(userId, CStr(acno)))
+            Assert.Equal(granted, read.DayLimit1)
+        Next
+    End Sub
+
+    ' An authorised customer with an SB account (type 10) passed by the checker.
+    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer, ByRef custNo As Integer) As Long
+        custNo = New dCustomer().GetNextCustomerNo()
+        Dim cust As New bCustomer With {.Code = custNo, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
+            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cust.Pass(custNo, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(1, 10)
+        ac.AcNo = If(last = 0, 1010000001L, last + 1)
+        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        ac.CustomerNumber = custNo : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
+        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+        Return CLng(ac.AcNo)
+    End Function
+
+End Class
