@@ -491,7 +491,7 @@ Public Class bBrGradeAcTypeCharges
                 If .GetRecord(pAcNo, Nothing, 0, 0.0F, True, True) Then
                     pAcType = dAc.AcType
                     If bBrMaster.GetRecord(dAc.BranchCode) Then
-                        pBrGradeId = bBrMaster.BranchGrade
+                        pBrGradeId = Val(bBrMaster.BranchGrade)
                     End If
                 End If
             End With
