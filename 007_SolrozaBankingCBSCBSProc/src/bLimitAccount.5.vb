@@ -308,7 +308,7 @@ Exit_Part:
         Dim dbStatistics As bStatistics
         Try
             dbStatistics = New bStatistics
-            If dbStatistics.GetRecord(Enums.iEnumClass.spStatictics.Category4, pSecCode, Nothing, "") Then
+            If dbStatistics.GetRecord(Enums.iEnumClass.spStatictics.SecurityNature, pSecCode, Nothing, "") Then
                 If dbStatistics.InsuranceReqd = 1 Then
                     bInsuranceReqd = True
                 Else
