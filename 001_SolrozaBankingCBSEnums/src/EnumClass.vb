@@ -1327,12 +1327,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum BranchTypeEnum
-        HeadOffice
-        TempBranch
-        RegionalOffice
-        Service_Branch
-        BranchYN
-        Agency
+        HeadOffice = 10
+        TempBranch = 1
+        RegionalOffice = 2
+        Service_Branch = 3
+        BranchYN = 4
+        Agency = 5
     End Enum
 
     Public Enum ButtonMode
