@@ -1,0 +1,90 @@
+-- Inter-branch and HO reconciliation (J33): GL transfers between branches and IBIT entries with their
+-- items. Plain SQL Server DDL, loaded through the SQL Server stand-in (not a real server); columns as
+-- bInterBranchGLPLTransfer, bIBITTransactions and bIBITITEM fill them.
+
+-- A GL transfer from one branch to another (bInterBranchGLPLTransfer); dInterBranchGLPLTransfer numbers AutoNo.
+CREATE TABLE InterBranchGLPLTransfer (
+  AutoNo int NOT NULL,
+  TransactionCode int,
+  Amount money,
+  DrBranchCode int,
+  DebitAcNo numeric(18,0),
+  DebitParti varchar(100),
+  CrBranchCode int,
+  CreditAcNo numeric(18,0),
+  CreditParti varchar(100),
+  EntryOpr int,
+  EntryNode int,
+  EntryDate datetime,
+  EntryTime datetime,
+  Authorised smallint,
+  Status smallint,
+  AuthOpr int,
+  AuthNode int,
+  AuthDate datetime,
+  AuthTime datetime,
+  IsCrAcknowledged smallint,
+  CrAckOpr int,
+  CrAckNode int,
+  CrAckDate datetime,
+  CrAckTime datetime,
+  IsDrAcknowledged smallint,
+  DrAckOpr int,
+  DrAckNode int,
+  DrAckDate datetime,
+  DrAckTime datetime,
+  IsDayEndEntryDone smallint,
+  TrnDate datetime,
+  TDBatchNumber int,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- IBIT items (bIBITITEM): the kinds of inter-branch entries.
+CREATE TABLE IBITITEM (
+  Code int NOT NULL,
+  AlphaCode varchar(20),
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- An IBIT entry: originated at BranchCode, responded at RespBrCode (bIBITTransactions); Auto numbered
+-- per branch and date by dIBITTransactions.
+CREATE TABLE IBITTransactions (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  IBITItemCode smallint,
+  RespBrCode int,
+  OAcno numeric(18,0),
+  OContraAcno numeric(18,0),
+  RAcno numeric(18,0),
+  RContraAcno numeric(18,0),
+  RespDate datetime,
+  CrDr smallint,
+  Amount money,
+  OParticulars varchar(100),
+  OScrollID int,
+  OTDBatchNumber int,
+  OVoucherType smallint,
+  OVoucherTakenFrom smallint,
+  OReferenceNumber int,
+  RParticulars varchar(100),
+  RScrollID int,
+  RTDBatchNumber int,
+  RVoucherType smallint,
+  RVoucherTakenFrom smallint,
+  RReferenceNumber int,
+  Operator int,
+  Supervisor int,
+  ROperator int,
+  RSupervisor int,
+  Status smallint,
+  Authorised smallint,
+  RAuthorised smallint,
+  CurrencyCode varchar(3),
+  CurrencyRate money,
+  CurrencyAmount money,
+  DayEndInd smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO
