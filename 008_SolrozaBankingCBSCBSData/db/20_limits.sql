@@ -123,7 +123,3 @@ CREATE TABLE FundsSweeping (
   Status smallint
 )
 GO
-
--- Debits waiting for authorisation on an account, read with a sweep's source balance (dFundsSweeping.GetValidListForTrf).
-ALTER TABLE AccountMaster ADD ShadowDr money
-GO
