@@ -77,21 +77,4 @@ CREATE TABLE IntAppliedDetails (
 )
 GO
 
--- Cards issued on an account; a closing marks them closed (dCustomerCards.UpdateStatusByAccountNumber).
-IF OBJECT_ID('CustomerCards') IS NULL
-CREATE TABLE CustomerCards (
-  CardNumber varchar(30) NOT NULL,
-  AcNo numeric(18,0),
-  SettlementMethod smallint,
-  CardProdStatus smallint,
-  RespRecordDate datetime,
-  RespOperator int,
-  RespEntryTime datetime,
-  RespEntryNode int,
-  RespAuthorised tinyint,
-  RespSupervisor int,
-  RespAuthorisedTime datetime,
-  RespAuthoNode int,
-  PRIMARY KEY (CardNumber)
-)
-GO
+-- Cards issued on an account, which a closing marks closed (dCustomerCards.UpdateStatusByAccountNumber): CustomerCards, in 28_cards.sql.
