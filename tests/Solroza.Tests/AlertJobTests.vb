@@ -5,7 +5,9 @@ Imports Solroza.Banking.CBS.Enums
 ' J29 alerts, AML and suspicious customers, run as the client runs it on the SQL Server stand-in
 ' (branch 1 working on 14-Dec-2026): the alert type for large transfer credits with the addresses it
 ' goes to (entered once); two customers marked suspicious, listed for authorisation and passed, after
-' which the customer master carries the mark; the risk review amounts for one base type (entered once).
+' which the customer master carries the mark, and an e-mail alert of the large credit goes to the
+' alert type's address (written, listed as pending, marked sent); the risk review amounts for one base
+' type (entered once).
 Public Class AlertJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -29,6 +31,7 @@ Public Class AlertJobTests
             Assert.Equal("9800000029", again.MobileNumber)
         End If
 
+        Dim amlMail As String = CStr(New bAlertMaster().GetList().Select("AlertType=" & TransferCreditAlert)(0)("eMailId"))
         Dim marks As New List(Of Integer)
         For Each name As String In {"RAVI KAPOOR", "SUNITA MEHRA"}
             Dim no As Integer = New dCustomer().GetNextCustomerNo()
@@ -41,6 +44,21 @@ Public Class AlertJobTests
             Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.False(mark.IsSuspiciousCustomer(no))
             marks.Add(mark.autoid)
+
+            ' The e-mail alert of the large credit to the alert type's address: an alert with no address
+            ' is not written; with one it waits until it is marked sent.
+            Dim alert As New bAlerts With {.AlertType = TransferCreditAlert, .CustomerNumber = no, .emailAlert = 1, .Priority = 1,
+                .EmailSubject = "LARGE CREDIT", .Message = "Credited INR 6000.00 to customer " & no, .UserID = 1, .NodeID = 3}
+            Assert.True(alert.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.Null(alert.GetPendingAlerts(EnumClass.AlertTypesEnum.EmailAlert, no, 0))
+            alert.email = amlMail
+            alert.emailAlert = 1
+            Assert.True(alert.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim waiting As DataTable = alert.GetPendingAlerts(EnumClass.AlertTypesEnum.EmailAlert, no, 0)
+            Assert.Single(waiting.Rows)
+            Assert.Equal(amlMail, waiting.Rows(0)("email"))
+            Assert.True(alert.UpdateSendStatus(CInt(waiting.Rows(0)("auto"))))
+            Assert.Null(alert.GetPendingAlerts(EnumClass.AlertTypesEnum.EmailAlert, no, 0))
         Next
 
         Dim pending As DataTable = New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1, 1, checker)
