@@ -110,7 +110,8 @@ CREATE TABLE CustomerCardResponse (
   PRIMARY KEY (Auto)
 )
 GO
--- Cards issued, one row a card and account (bCustomerCards).
+-- Cards issued, one row a card and account (bCustomerCards); other areas read it too.
+IF OBJECT_ID('CustomerCards') IS NULL
 CREATE TABLE CustomerCards (
   ReqAuto int,
   BranchCode int,
