@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' on 14-Dec-2026): the bank's locker parameters and branch 1's rent for locker type J27 (entered once);
 ' two lockers with their keys entered and passed; two customers each with a locker account (type 60)
 ' to whom a locker is allotted and the allotment passed; a visit to the locker room with the wrong and
-' then the right password; a waiting-list entry; an item taken in safe custody and passed.
+' then the right password; an extra operation charged and passed; a waiting-list entry; an item taken
+' in safe custody and passed.
 Public Class LockerJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -42,6 +43,21 @@ Public Class LockerJobTests
             visit.strPassword = "J27KEY"
             Assert.True(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.Equal(1, visit.GetList(1, acno).Rows.Count)
+
+            ' An extra operation entered on the locker's charges (free, so no voucher) and passed by the
+            ' checker, not by its maker; the locker account counts it.
+            Dim charge As New bLockerOperationCharges With {.LockerAcno = acno, .LockerType = LockerType, .LockerNumber = lockerNo,
+                .DebitAcno = acno, .TrnDate = WorkingDate, .BranchCode = 1, .CrDr = EnumClass.TransactionNatureEnum.Debit, .AdditionalOpr = 1,
+                .Particulars = "EXTRA OPERATION", .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
+            Dim chargeNo As Integer = 1
+            Do While New bLockerOperationCharges().GetRecord(chargeNo) : chargeNo += 1 : Loop
+            Assert.True(charge.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim maker As New bLockerOperationCharges
+            Assert.False(maker.PassLockerCharges(chargeNo, EnumClass.TransactionPassRejectEnum.Pass, 1, 3))
+            Assert.Equal(maker.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1066"), maker.ErrorStr)
+            Assert.True(New bLockerOperationCharges().PassLockerCharges(chargeNo, EnumClass.TransactionPassRejectEnum.Pass, checker, 3))
+            Assert.True(la.GetRecord(acno))
+            Assert.Equal(1S, la.AdditionalOpr)
         Next
 
         ' A waiting-list entry for the same type, numbered after the branch's last one.
