@@ -1,8 +1,8 @@
--- Alerts, AML and suspicious customers (J29): alert types, the alert pool the vouchers write to,
--- the alert parameters per account type and account, and suspicious-customer marks. Plain SQL Server
--- DDL; columns and types as bAlertMaster/bAlerts/bSuspiciousCustomer and their data classes
--- (dALERTMaster, dAlerts, dSuspiciousCustomer, dDailytransactions.MarkEntryInAlertPoolNewPara) name
--- them. Batches are split on lines holding just GO.
+-- Alerts, AML and suspicious customers (J29): alert types, the alert pool, the alert parameters per
+-- customer and customer type (a card's welcome message reads them), and suspicious-customer marks.
+-- Plain SQL Server DDL; columns and types as bAlertMaster/bAlerts/bSuspiciousCustomer and their data
+-- classes (dALERTMaster, dAlerts, dSuspiciousCustomer, dCustomerAlerts) name them. Batches are split
+-- on lines holding just GO.
 
 -- Alert types with the addresses they go to (bAlertMaster); dALERTMaster numbers Auto.
 CREATE TABLE AlertMaster (
@@ -47,31 +47,7 @@ CREATE TABLE Alerts (
   PRIMARY KEY (Auto)
 )
 GO
--- Alert settings per account type and currency, and per account (a voucher's alert reads both).
-CREATE TABLE AcTypeAlertParameters (
-  AcType int NOT NULL,
-  CurrencyCode varchar(10) NOT NULL,
-  AlertCode smallint NOT NULL,
-  IsLive smallint,
-  TrnAmount money,
-  MarginDays int,
-  LastExecutedUpto datetime,
-  VIPOnly smallint,
-  MinBalance money,
-  EmailAlert smallint,
-  PRIMARY KEY (AcType, CurrencyCode, AlertCode)
-)
-GO
-CREATE TABLE AccountAlertParameters (
-  AcNo numeric(18,0) NOT NULL,
-  AlertCode smallint NOT NULL,
-  IsLive smallint,
-  TrnAmount money,
-  MinBalance money,
-  EmailAlert smallint,
-  PRIMARY KEY (AcNo, AlertCode)
-)
-GO
+-- Alert settings per customer (language and whether live).
 CREATE TABLE CustomerAlertParameters (
   CustId int NOT NULL,
   AlertCode smallint NOT NULL,
@@ -89,15 +65,6 @@ CREATE TABLE CustTypeAlertParameters (
   IsLive smallint,
   EmailAlert smallint,
   PRIMARY KEY (CustomerBaseType, CustomerType, AlertCode)
-)
-GO
--- Message templates per alert type and language (dCustomerAlerts.GetPushSMSString); none here, so
--- the vouchers' own wording is used.
-CREATE TABLE AlertParametersNew (
-  AlertType smallint NOT NULL,
-  LangCode smallint,
-  Descr varchar(200),
-  AlertDescr varchar(1000)
 )
 GO
 -- Suspicious marks on customers (bSuspiciousCustomer); dSuspiciousCustomer numbers AutoId.

@@ -15,7 +15,7 @@ Public Class AlertJobTests
     Private Const TransferCreditAlert As Short = 48
 
     <Fact>
-    Public Sub CustomersMarkedSuspiciousAreListedAndPassed()
+    Public Sub AlertsAreSentAndCustomersMarkedSuspiciousArePassed()
         Client.Run(AddressOf SuspiciousScenario)
     End Sub
 
