@@ -233,4 +233,33 @@ Public Class ReturnsJobTests
         Return ac.AcNo
     End Function
 
+    <Fact>
+    Public Sub AnInspectionWithANegativeFindingIsPassedAndMarksTheCustomer()
+        Client.Run(AddressOf InspectionScenario)
+    End Sub
+
+    ' An inspection of an account entered by admin waits in the account's list, is passed by the
+    ' checker and then gives its customer a negative inspection status; a second one is rejected.
+    Private Shared Sub InspectionScenario()
+        Dim cust As Integer = AccountJobTests.NewCustomer("RAJ KUMAR")
+        Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "RAJ KUMAR", 0)
+        Dim supervisor As Integer = Checker()
+        For Each finding As Short In {2S, 1S}
+            Dim entry As New bInspectionTransaction With {.BranchCode = 1, .Acno = ac.AcNo, .CustNo = cust, .LimitNo = 1,
+                .DoneBy = "BRANCH AUDIT", .Remark1 = "STOCK CHECKED", .InspectionDate = #12/14/2026#, .Status = finding, .Operator_Renamed = 1}
+            Assert.True(entry.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim waiting As DataTable = New bInspectionTransaction().GetListForAuthorisation(ac.AcNo)
+        Assert.Equal(2, waiting.Rows.Count)
+        Assert.False(New bInspectionTransaction().GetInspectionStatus(#12/14/2026#, cust))
+        For Each row As DataRow In waiting.Rows
+            Dim autho As New bInspectionTransaction
+            Dim decision = If(CShort(row("Status")) = 2S, EnumClass.TransactionPassRejectEnum.Pass, EnumClass.TransactionPassRejectEnum.Reject)
+            Assert.True(autho.PassReject(supervisor, CInt(row("Auto")), decision))
+            Assert.True(autho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        Assert.Equal(0, New bInspectionTransaction().GetListForAuthorisation(ac.AcNo).Rows.Count)
+        Assert.True(New bInspectionTransaction().GetInspectionStatus(#12/14/2026#, cust))
+    End Sub
+
 End Class
