@@ -41,8 +41,8 @@ Public Class EnumClass
         GeneralLedgerOrProfitAndLoss
         Loan
         OtherLiability
-        AccountBaseTypeLimit
-        AccountBaseTypeRecurringDeposits
+        AccountBaseTypeLimit = 2
+        AccountBaseTypeRecurringDeposits = 5
         AccountBaseTypeLoanAccount
         LoanAdvance
         Term_Deposits
