@@ -863,6 +863,8 @@ Partial Public Class bDailyTransactions
 
                     ' On failure, the offline warnings are moved into PassingMessages and
                     ' WarningMessages is emptied before refusing.
+                    ' The off-line check reads myAccount, which this passing path has not loaded.
+                    If myAccount Is Nothing Then myAccount = Accounts
                     If IsValidForOffLine() = False Then
                         PassingMessages = PassingMessages & WarningMessages
 
