@@ -386,3 +386,17 @@ CREATE TABLE TrnRemitDetails (
   PRIMARY KEY (Auto, TrnDate, BranchCode)
 )
 GO
+
+-- Off-line withdrawal limits of an account (bOfflineLimits / dOffLineLimits, where Acno), read when a
+-- debit is passed on an account whose branch counts as off line (BranchMaster.HODesignatedStatus 0).
+CREATE TABLE OffLineLimits (
+  Acno numeric(18,0) NOT NULL PRIMARY KEY,
+  BranchLimit money,
+  BankLimit money,
+  SanctionDate datetime,
+  SanctionMode smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint
+)
+GO
