@@ -63,3 +63,20 @@ CREATE TABLE Cashier (
   PRIMARY KEY (BranchCode, Code, CurrencyCode)
 )
 GO
+
+-- Tokens of a branch (bTokenMaster / dTokenMaster): a cash withdrawal voucher entered with a token
+-- sets its Status to 1 until the teller pays the voucher and frees it (0). Guarded, as 26_dayend.sql
+-- makes it for the day end; key as bTokenMaster saves a row.
+IF OBJECT_ID('TokenMaster') IS NULL
+CREATE TABLE TokenMaster (
+  BranchCode int NOT NULL,
+  TokenNo int NOT NULL,
+  Status tinyint,
+  Description varchar(100),
+  Remark varchar(255),
+  IssuedDate datetime,
+  Operator int,
+  Supervisor int,
+  PRIMARY KEY (BranchCode, TokenNo)
+)
+GO
