@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (branch 1 working on 14-Dec-2026): a teller user at a terminal, the teller's INR
 ' account passed and the drawer opened with notes; a cash deposit of 1000 (two notes of 500) and a
 ' withdrawal of 500 (five notes of 100) on an SB account, each diverted and passed by a supervisor;
-' the drawer's notes and totals and the account's balance read back.
+' the drawer's notes and totals and the account's balance read back; then a withdrawal of 200 by token
+' (the officer's voucher passed, paid by the teller) and one over the balance, refused at passing.
 Public Class CashJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -60,7 +61,47 @@ Public Class CashJobTests
         Assert.Equal(after.ClosingBalance - 500D, paid.ClosingBalance)
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(500D, ac.AccountMaster.ClearBalance)
+
+        ' A withdrawal of 200 by token 801: the officer's voucher, passed, holds the token until the
+        ' teller pays it in two notes of 100 and frees it.
+        Dim token As New bTokenMaster
+        If Not token.GetRecord(1, "801") Then
+            token = New bTokenMaster With {.BranchCode = 1, .Number = "801", .Description = "J08 TOKEN"}
+            Assert.True(token.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), token.ErrorStr)
+        End If
+        Dim byToken As bDailyTransactions = Withdrawal(sb, 200D, teller, "801")
+        Assert.False(New bDailyTransactions().IsValidTokenForTrn(1, "801"))
+        Dim officer As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(officer.PassTrn(1, byToken.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1), officer.ErrorStr)
+        Dim pay As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcPayment, 200D)
+        pay.TokenID = "801"
+        pay.C100 = 2
+        Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), pay.ErrorStr)
+        Assert.True(New bDailyTransactions().IsValidTokenForTrn(1, "801"))
+        Dim tokenPaid As New bCashier
+        Assert.True(tokenPaid.GetRecordByCurrCode(1, "INR", teller))
+        Assert.Equal(paid.C100 - 2, tokenPaid.C100)
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(300D, ac.AccountMaster.ClearBalance)
+
+        ' A withdrawal of 5000 over the 300 left is not passed: the shortfall comes first (the off-line
+        ' notes after it come from branch 1's numbers reading as another branch's).
+        Dim over As bDailyTransactions = Withdrawal(sb, 5000D, teller, "")
+        Dim refuse As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.False(refuse.PassTrn(1, over.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1))
+        Assert.StartsWith(String.Format(refuse.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "4700.00") & "|", refuse.ErrorStr)
     End Sub
+
+    ' The officer's cash withdrawal voucher on the account, with the customer's token.
+    Private Shared Function Withdrawal(ByVal acno As Double, ByVal amount As Decimal, ByVal teller As Integer, ByVal token As String) As bDailyTransactions
+        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
+            .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.CashDebit, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.CASH,
+            .VoucherType = EnumClass.VoucherTypesEnum.DebitVoucher, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE,
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J08 TOKEN", .TokenID = token,
+            .OperatorID = teller, .EntryNode = 3}
+        Assert.True(v.InsertUpdateRecord(), v.ErrorStr)
+        Return v
+    End Function
 
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
     ' and the drawer opened with 10 notes of 100; all entered once and re-used.
