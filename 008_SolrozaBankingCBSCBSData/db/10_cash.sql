@@ -80,3 +80,44 @@ CREATE TABLE TokenMaster (
   PRIMARY KEY (BranchCode, TokenNo)
 )
 GO
+
+-- Currency conversions at the counter (J03, bTrnCurrencyConversion / dTrnCurrencyConversion): filled by
+-- the teller's receipt of foreign cash (cashier option 14, ReceiptCashierAuto) and settled by the payment
+-- in the other currency (option 15, PaymentDone, PaymentCashierAuto); Auto is numbered per branch.
+CREATE TABLE TrnCurrencyConversion (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  TrnDate datetime,
+  Amount money,
+  CurrencyCode varchar(10),
+  CurrencyAmount money,
+  CurrencyRate numeric(18,6),
+  ToCurrencyCode varchar(10),
+  ToCurrencyRate numeric(18,6),
+  ConvertRate numeric(18,6),
+  ConvertAmount money,
+  DecimalAmount money,
+  Particulars varchar(255),
+  ScrollID int,
+  TDBatchNumber int,
+  Operator int,
+  EntryNode int,
+  Supervisor int,
+  AuthoNode int,
+  Status smallint,
+  PaymentDone smallint,
+  IsOtherCurrency smallint,
+  ReceiptCashierAuto int,
+  PaymentCashierAuto int,
+  OtherCurrencyRate numeric(18,6),
+  CableConvertAmount money,
+  DiffExchangeAmount money,
+  auctionauto int,
+  Auctiondate datetime,
+  AuctionNumber int,
+  LicenseNumber varchar(50),
+  BidderNo int,
+  SettleType tinyint,
+  PRIMARY KEY (Auto, BranchCode)
+)
+GO
