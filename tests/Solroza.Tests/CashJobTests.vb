@@ -103,6 +103,96 @@ Public Class CashJobTests
         Return v
     End Function
 
+    <Fact>
+    Public Sub J03_ACurrencyConversionIsTakenInDollarsAndPaidInRupees()
+        Client.Run(AddressOf ConversionScenario)
+    End Sub
+
+    ' J03: the teller takes 100 US dollars (cashier option 14, the conversion voucher filled with the
+    ' rate) and pays out the 8300 rupees (option 15, the conversion settled); each leg posts a voucher
+    ' to its currency's nostro head. The teller voucher the bank parameters ask for is set for the
+    ' scenario and put back after it.
+    Private Shared Sub ConversionScenario()
+        CreatePostingProcedures()
+        SetPassingLimit(9, 100000D)
+        Dim terminal As Short
+        Dim teller As Integer = OpenTeller("j08cash", terminal)
+        OpenHead(UsdNostro, "J03 NOSTRO USD")
+        OpenHead(InrNostro, "J03 NOSTRO INR")
+        OpenHead(UsdTellerGL, "J03 TELLER USD", 1, EnumClass.eAccountNature.ccTellerType)
+        For Each c In {New With {.Code = "USD", .Nostro = UsdNostro}, New With {.Code = "INR", .Nostro = InrNostro}}
+            Dim cur As New bCurrency
+            If Not cur.GetRecord(c.Code) Then
+                cur = New bCurrency With {.Code = c.Code, .NumCode = 840S, .Name = "US DOLLAR", .ShortName = c.Code, .FracName = "CENTS",
+                    .InterestDays = 360, .IsLive = 1, .RateRoundOff = 0.01D, .NotRate = 83D, .BuyingRate = 83D, .SellingRate = 84D}
+                Assert.True(cur.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+                Assert.True(cur.GetRecord(c.Code))
+            End If
+            If cur.NostroGLAcno <> c.Nostro Then
+                cur.NostroGLAcno = c.Nostro
+                Assert.True(cur.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            End If
+        Next
+        Dim ca As New bCashierAccounts
+        If Not ca.GetRecord(1, teller, "USD") Then
+            ca = New bCashierAccounts With {.BranchCode = 1, .CashierId = teller, .CurrencyCode = "USD", .TellerGLAcNo = CLng(UsdTellerGL), .EntryOpr = 1, .EntryNode = 3}
+            Assert.True(ca.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            ca.EntrySupervisor = 1
+            Assert.True(ca.Pass(1, teller, "USD"))
+        End If
+
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        Dim tellerVoucher As Short = bank.TellerGLAcEntryReqd
+        bank.TellerGLAcEntryReqd = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim take As bCashierTransactions = Counter(teller, terminal, 14, "USD", 100D)
+            take.C100 = 1
+            take.MyTrnCurrConvObj = New bTrnCurrencyConversion With {.BranchCode = 1, .TrnDate = WorkingDate, .Amount = 100D, .CurrencyCode = "USD",
+                .CurrencyAmount = 100D, .CurrencyRate = 83D, .ToCurrencyCode = "INR", .ToCurrencyRate = 1D, .ConvertRate = 83D, .ConvertAmount = 8300D,
+                .OperatorID = teller, .EntryNode = terminal, .Particulars = "J03 CONVERSION"}
+            Assert.True(take.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), take.ErrorStr)
+            Dim conv As New bTrnCurrencyConversion
+            Assert.True(conv.GetRecordByReceiptCashierAuto(take.Auto, WorkingDate, 1))
+            Assert.Equal(8300D, conv.ConvertAmount)
+            Assert.Equal(0S, conv.PaymentDone)
+
+            Dim pay As bCashierTransactions = Counter(teller, terminal, 15, "INR", 8300D)
+            pay.C500 = 16 : pay.C100 = 3
+            pay.MyTrnCurrConvObj = conv
+            Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), pay.ErrorStr)
+            Dim settled As New bTrnCurrencyConversion
+            Assert.True(settled.GetRecordByPaymentCashierAuto(pay.Auto, WorkingDate, 1))
+            Assert.Equal(1S, settled.PaymentDone)
+            Assert.Equal(conv.AutoID, settled.AutoID)
+
+            ' Each leg's voucher on its nostro head, in its own currency.
+            For Each leg In {New With {.Cash = take, .Acno = UsdNostro, .Currency = "USD", .Amount = 100D},
+                             New With {.Cash = pay, .Acno = InrNostro, .Currency = "INR", .Amount = 8300D}}
+                Dim v As New bDailyTransactions
+                Assert.True(v.GetRecord(1, WorkingDate, leg.Cash.DailyAuto, Nothing, Nothing))
+                Assert.Equal(leg.Acno, v.AcNo)
+                Assert.Equal(leg.Currency, v.CurrencyCode)
+                Assert.Equal(leg.Amount, v.Amount)
+            Next
+        Finally
+            bank = New bBankParameters
+            Assert.True(bank.GetRecord())
+            bank.TellerGLAcEntryReqd = tellerVoucher
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End Try
+    End Sub
+
+    Private Const UsdNostro As Double = 9999001000301, InrNostro As Double = 9999001000302, UsdTellerGL As Double = 9999001000303
+
+    ' A counter entry of the teller in a currency, as the client fills it for an option without an account.
+    Private Shared Function Counter(ByVal teller As Integer, ByVal terminal As Short, ByVal optionId As Short, ByVal currency As String, ByVal amount As Decimal) As bCashierTransactions
+        Return New bCashierTransactions With {.BranchCode = 1, .TrnDate = WorkingDate, .CashierNumber = CShort(teller), .CashierID = CShort(teller),
+            .EntryNode = terminal, .OptionId = optionId, .Amount = amount, .CurrencyCode = currency,
+            .CrDr = If(optionId = 14, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit)}
+    End Function
+
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
     ' and the drawer opened with 10 notes of 100; all entered once and re-used.
     Private Shared Function OpenTeller(ByVal alpha As String, ByRef terminal As Short) As Integer

@@ -47,7 +47,7 @@ Public Class ChartJobTests
         Assert.Equal("RETAIL", rows.Select("Currency = 'USD'")(0)("Name"))
         Assert.Equal(0.3D, CDec(rows.Select("Currency = 'EUR'")(0)("SellVarianceMinus")))
         ' The currency-conversion voucher (bTrnCurrencyConversion) is made by the cashier's receipt and payment
-        ' (bCashierTransactions, J08 cash): not part of this test.
+        ' (bCashierTransactions, J08 cash): CashJobTests.J03_ACurrencyConversionIsTakenInDollarsAndPaidInRupees.
     End Sub
 
     <Fact>
