@@ -1071,8 +1071,8 @@ Public Class EnumClass
         BaseSB
         BaseCA
         gClientDeposits
-        SavingAccounts
-        BorrowingAccounts
+        SavingAccounts = 2
+        BorrowingAccounts = 75
         All
         BorrowerAccount
         GeneralLedgerAccount
