@@ -577,23 +577,23 @@ Public Class bPensionMaster
             dr("PensionType") = IIf(PensionType <= 0, DBNull.Value, PensionType)
 
             ' A blank or whitespace-only nominee name is stored as NULL and reads back as "".
-            dr("NomName1") = IIf(String.IsNullOrEmpty(NomName1) OrElse NomName1.Trim = "", DBNull.Value, NomName1.Trim)
+            dr("NomName1") = If(String.IsNullOrEmpty(NomName1) OrElse NomName1.Trim = "", DBNull.Value, NomName1.Trim)
             dr("NomRel1") = IIf(NomRel1 <= 0, DBNull.Value, NomRel1)
             dr("NomDOB1") = IIf(IsDateNull(NomDOB1), DBNull.Value, NomDOB1)
 
-            dr("NomName2") = IIf(String.IsNullOrEmpty(NomName2) OrElse NomName2.Trim = "", DBNull.Value, NomName2.Trim)
+            dr("NomName2") = If(String.IsNullOrEmpty(NomName2) OrElse NomName2.Trim = "", DBNull.Value, NomName2.Trim)
             dr("NomRel2") = IIf(NomRel2 <= 0, DBNull.Value, NomRel2)
             dr("NomDOB2") = IIf(IsDateNull(NomDOB2), DBNull.Value, NomDOB2)
 
-            dr("NomName3") = IIf(String.IsNullOrEmpty(NomName3) OrElse NomName3.Trim = "", DBNull.Value, NomName3.Trim)
+            dr("NomName3") = If(String.IsNullOrEmpty(NomName3) OrElse NomName3.Trim = "", DBNull.Value, NomName3.Trim)
             dr("NomRel3") = IIf(NomRel3 <= 0, DBNull.Value, NomRel3)
             dr("NomDOB3") = IIf(IsDateNull(NomDOB3), DBNull.Value, NomDOB3)
 
-            dr("NomName4") = IIf(String.IsNullOrEmpty(NomName4) OrElse NomName4.Trim = "", DBNull.Value, NomName4.Trim)
+            dr("NomName4") = If(String.IsNullOrEmpty(NomName4) OrElse NomName4.Trim = "", DBNull.Value, NomName4.Trim)
             dr("NomRel4") = IIf(NomRel4 <= 0, DBNull.Value, NomRel4)
             dr("NomDOB4") = IIf(IsDateNull(NomDOB4), DBNull.Value, NomDOB4)
 
-            dr("NomName5") = IIf(String.IsNullOrEmpty(NomName5) OrElse NomName5.Trim = "", DBNull.Value, NomName5.Trim)
+            dr("NomName5") = If(String.IsNullOrEmpty(NomName5) OrElse NomName5.Trim = "", DBNull.Value, NomName5.Trim)
             dr("NomRel5") = IIf(NomRel5 <= 0, DBNull.Value, NomRel5)
             dr("NomDOB5") = IIf(IsDateNull(NomDOB5), DBNull.Value, NomDOB5)
 
