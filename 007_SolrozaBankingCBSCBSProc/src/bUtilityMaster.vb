@@ -197,7 +197,7 @@ Public Class bUtilityMaster
                 ' ChargesPLAcName is refreshed only for a positive number. Otherwise it keeps the
                 ' name from an earlier load.
                 If ChargesPLAcno > 0 Then ChargesPLAcName = gAccountName(ChargesPLAcno)
-                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.spUProd, ServiceType)
+                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.UtilityServiceTypes, ServiceType)
 
                 Return True
             End If
@@ -332,7 +332,7 @@ Public Class bUtilityMaster
             Else
                 ' The description is refreshed here so it matches a service type the user has just
                 ' changed.
-                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.spUProd, ServiceType)
+                ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.UtilityServiceTypes, ServiceType)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsValid", gModuleName)
