@@ -97,15 +97,9 @@ Public Class GovernmentJobTests
         Assert.True(pass.GetRecord(pm.PPONo))
         Assert.Equal(CShort(EnumClass.AuthorisedEnum.Authorised), pass.Authorised)
 
-        ' The month's pension (basic 12000 + DA 1000 + medical 500) credited by transfer and recorded
-        ' (savings accounts, type 10, may take their first entry by transfer).
-        Dim sbType As New bAccountType
-        Assert.True(sbType.GetRecord(10, "INR"))
-        If sbType.FirstEntryTrfAllowed <> 1 Then
-            sbType.FirstEntryTrfAllowed = 1
-            Assert.True(sbType.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim credit As Integer = Transfer(PensionHead, sb, 13500D, "J30 PENSION DEC 2026")
+        ' The month's pension (basic 12000 + DA 1000 + medical 500) credited by transfer and recorded.
+        FirstEntryByTransfer()
+        Dim credit As Integer = Transfer(Br, PensionHead, sb, 13500D, "J30 PENSION DEC 2026")
         Dim pay As New bTrnPensionPayment With {.PPONo = pm.PPONo, .DailyAuto = credit, .BranchCode = Br, .TrnDate = WorkingDate,
             .CreditAcNo = sb, .Basic = 12000D, .DA = 1000D, .MedicalAllownce = 500D, .PensionType = 1}
         Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -137,7 +131,7 @@ Public Class GovernmentJobTests
 
     ' A cash credit to the account, passed; gives the voucher's number.
     Private Shared Function Cash(ByVal acno As Double, ByVal amount As Decimal, ByVal particulars As String) As Integer
-        Dim v As bDailyTransactions = Voucher(acno, EnumClass.TransactionNatureEnum.CashCredit, amount, particulars)
+        Dim v As bDailyTransactions = Voucher(Br, acno, EnumClass.TransactionNatureEnum.CashCredit, amount, particulars)
         v.TrnType = 1
         Assert.True(v.IsValid(), v.ErrorStr)
         Assert.True(v.InsertUpdateRecord(), v.ErrorStr)
@@ -146,23 +140,35 @@ Public Class GovernmentJobTests
         Return v.TrnAuto
     End Function
 
-    ' Dr one account / Cr the other as one transfer scroll, passed; gives the credit voucher's number.
-    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal particulars As String) As Integer
-        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, particulars)
+    ' Savings accounts (type 10) may take their first entry by transfer.
+    Friend Shared Sub FirstEntryByTransfer()
+        Dim sbType As New bAccountType
+        Assert.True(sbType.GetRecord(10, "INR"))
+        If sbType.FirstEntryTrfAllowed = 1 Then Return
+        sbType.FirstEntryTrfAllowed = 1
+        Assert.True(sbType.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' Dr one account / Cr the other as one transfer scroll at the branch, passed; gives the credit
+    ' voucher's number (and the debit's in drAuto).
+    Friend Shared Function Transfer(ByVal br As Integer, ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal,
+                                    ByVal particulars As String, Optional ByRef drAuto As Integer = 0) As Integer
+        Dim dr As bDailyTransactions = Voucher(br, drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, particulars)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, particulars)
+        Dim cr As bDailyTransactions = Voucher(br, crAc, EnumClass.TransactionNatureEnum.Credit, amount, particulars)
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, Br), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, br), autho.ErrorStr)
+        drAuto = dr.TrnAuto
         Return cr.TrnAuto
     End Function
 
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, ByVal particulars As String) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
+    Friend Shared Function Voucher(ByVal br As Integer, ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, ByVal particulars As String) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = br, .TrnDate = WorkingDate,
             .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.TransferDebit, EnumClass.VoucherTypesEnum.DebitVoucher, EnumClass.VoucherTypesEnum.CreditVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = particulars, .OperatorID = 1, .EntryNode = 3}

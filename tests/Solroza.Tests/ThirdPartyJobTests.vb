@@ -1,0 +1,117 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J31 third-party products, run as the client runs it on the SQL Server stand-in with the database
+' folder's starting data (working date 14-Dec-2026), at a branch of four digits (a copy of branch 1):
+' an insurer's scheme and two premiums due, each debited from the holder's SB account and marked
+' received; a mutual-fund purchase passed; the day's gold rate, 50 g bought and 10 g sold; a
+' commemorative coin with its stock and sale heads.
+Public Class ThirdPartyJobTests
+
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
+    Private Const Br As Integer = 1031
+    Private Const InsurerHead As Double = 1031001003101, FundHead As Double = 1031001003102
+    Private Const CoinStock As Double = 1031001003103, CoinIncome As Double = 1031001003104
+    Private Const Insurer As Integer = 31
+
+    <Fact>
+    Public Sub PremiumsAreDebitedFromSbAndFundsBullionAndCoinsAreRecorded()
+        Client.Run(AddressOf ThirdPartyScenario)
+    End Sub
+
+    Private Shared Sub ThirdPartyScenario()
+        CreatePostingProcedures()
+        InterBranchJobTests.CopyBranch(Br, "J31 BRANCH", "J31")
+        SetPassingLimit(9, 1000000D, Br)
+        OpenHead(InsurerHead, "J31 INSURER PREMIUMS", Br)
+        OpenHead(FundHead, "J31 FUNDING", Br)
+        OpenHead(CoinStock, "J31 COIN STOCK", Br)
+        OpenHead(CoinIncome, "J31 COIN SALE INCOME", Br)
+        GovernmentJobTests.FirstEntryByTransfer()
+
+        ' The insurer's scheme.
+        Dim scheme As New bInsuranceType With {.Code = 1, .CompCode = Insurer}
+        If Not scheme.GetRecord(0) Then
+            scheme = New bInsuranceType With {.Code = 1, .CompCode = Insurer, .Name = "J31 TERM PLAN"}
+            Assert.True(scheme.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Assert.Equal(1, scheme.GetList(Insurer, EnumClass.myListOptions.ByDescr).Rows.Count)
+
+        ' The holder's SB account, funded with 5000.
+        Dim sb As Double = SharesJobTests.OpenAccount("MEERA NAIR", 10, Br)
+        GovernmentJobTests.Transfer(Br, FundHead, sb, 5000D, "J31 FUNDING")
+
+        ' A premium debit dated a day the branch is not working on is refused by the code's own check.
+        Dim late As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, 1200D, "J31 PREMIUM")
+        late.TrnDate = WorkingDate.AddDays(1)
+        Assert.False(late.IsValid())
+        Assert.Equal(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
+
+        ' Two premiums due, each debited from SB to the insurer and marked received with its voucher.
+        Dim policy0 As Long = CLng(sb) Mod 100000000L * 10
+        For Each p As Object() In {New Object() {1L, 1200D}, New Object() {2L, 800D}}
+            Dim policy As Long = policy0 + CLng(p(0))
+            Dim req As New bInsurancePremiumRequest With {.PolicyNumber = policy, .DueDate = WorkingDate, .PremiumAmount = CDec(p(1)),
+                .PolicyHolderName = "MEERA NAIR", .DebitAccountNo = sb, .BranchCode = Br, .InsuranceType = 1, .Sumassure = 500000D,
+                .InsurancePartyCrAcNo = InsurerHead, .Premiumtype = "P", .Status = 0}
+            Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim auto As Integer
+            GovernmentJobTests.Transfer(Br, sb, InsurerHead, CDec(p(1)), "J31 PREMIUM " & policy, auto)
+            Dim rec As New bInsurancePremiumRequest
+            Assert.True(rec.GetRecord(policy, WorkingDate))
+            rec.DailyAuto = auto : rec.RecDate = WorkingDate : rec.RecAmount = CDec(p(1)) : rec.IsProcess = 1 : rec.ProcessDate = WorkingDate
+            Assert.True(rec.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            Dim back As New bInsurancePremiumRequest
+            Assert.True(back.GetRecordbyDailyAuto(auto, WorkingDate, Br))
+            Assert.Equal(policy, back.PolicyNumber)
+            Assert.Equal(CByte(1), back.IsProcess)
+        Next
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(3000D, ac.AccountMaster.ClearBalance)
+
+        ' A mutual-fund purchase of 100 units at 25 for the client, passed.
+        Dim dp As String = "J31DP" & CLng(sb) Mod 100000L
+        Dim mf As New bMutualFundTrans With {.TrnDate = WorkingDate, .BranchCode = Br, .CRDR = 1, .DPID = dp, .ClientId = sb, .Fund = 1,
+            .Scheme = 1, .Units = 100, .Rate = 25, .Amount = 2500, .EntryOpr = 1, .EntryNode = 3, .EntryDate = WorkingDate}
+        Assert.True(mf.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim mfPass As New bMutualFundTrans
+        Assert.True(mfPass.GetRecord(mf.Auto_Renamed, WorkingDate))
+        mfPass.Authorised = 1 : mfPass.EntrySpr = CShort(SharesJobTests.Officer())
+        Assert.True(mfPass.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(mf.GetRecord(mf.Auto_Renamed, WorkingDate))
+        Assert.Equal(1S, mf.Authorised)
+        Assert.Equal(2500D, CDec(mf.Amount))
+
+        ' The day's gold rate; 50 g bought and 10 g sold at it leave 40 g.
+        Dim rate As New bBullionRates
+        If Not rate.GetRecord(1, WorkingDate) Then
+            rate = New bBullionRates With {.BullionType = 1, .RateDate = WorkingDate, .Rate = 6500D, .CurrencyCode = "INR", .EntryOpr = 1,
+                .EntryNode = 3, .EntryTime = Now, .CorrectedOpr = 1, .CorrectedNode = 3}
+            Assert.True(rate.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(rate.GetRecord(1, WorkingDate))
+        End If
+        For Each t As Object() In {New Object() {1S, 50.0}, New Object() {2S, 10.0}}
+            Dim bt As New bBullionTrans With {.TrnDate = WorkingDate, .BranchCode = Br, .CRDR = CShort(t(0)), .DPID = dp, .ClientId = sb,
+                .PurchaseDate = WorkingDate, .Qty = CDbl(t(1)), .Rate = CDbl(rate.Rate), .Type = 1, .Authorised = 1, .EntryOpr = 1,
+                .EntrySpr = CShort(SharesJobTests.Officer()), .EntryNode = 3, .EntryDate = WorkingDate}
+            Assert.True(bt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Assert.Equal(40.0, New bBullionTrans().GetStockValue(dp, sb, 1))
+
+        ' A commemorative coin, entered once.
+        Dim coin As New bCommemoRativeMst
+        If Not coin.GetRecordCode("J31C", Nothing) Then
+            coin = New bCommemoRativeMst With {.code = "J31C", .Currency = "INR", .Description = "J31 JUBILEE COIN", .FaceValue = 100D,
+                .SellValue = 1500D, .BalanceGlAcno = CoinStock, .IncomeGlAcno = CoinIncome, .CreditGLAcno = CoinStock, .OperatorId = 1,
+                .EntryNode = 3, .EntryTime = Now}
+            coin.Auto = coin.AutoNo()
+            Assert.True(coin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(coin.GetRecordCode("J31C", Nothing))
+        End If
+        Assert.Equal(1500D, coin.SellValue)
+        Assert.Equal(CoinStock, coin.BalanceGlAcno)
+    End Sub
+
+End Class
