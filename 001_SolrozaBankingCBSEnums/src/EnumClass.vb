@@ -3084,8 +3084,8 @@ Public Class EnumClass
         Amendment = 1
         Cancellation
         Retirement
-        LC
-        LG
+        LC = 0
+        LG = 5
         Custom
         AmdBook
         CanBook
