@@ -5235,7 +5235,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum TrueFalseEnum
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum TypeCodeEnum
