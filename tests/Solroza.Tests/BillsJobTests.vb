@@ -5,12 +5,16 @@ Imports Solroza.Banking.CBS.Enums
 ' J22 bills parameters and limits, run as the client runs them on the SQL Server stand-in: a bills
 ' control (outward bills, calling code J22) with its income, paid and GL heads; cheque bills limits of
 ' 50000 and 20000 for two customers, entered and authorised; a limit without a sanctioned amount is
-' refused with the code's own message.
+' refused with the code's own message. A letter of credit of 100000 opened on a term deposit account
+' (J24's type 24: the LC code takes accounts of base types 3, 4 and 6) and passed: its contra entries
+' go to the currency's LC heads.
 Public Class BillsJobTests
 
     Private Const Br As Integer = 1022
     Private Const IncomeHead As Double = 9999001002201
     Private Const BillsHead As Double = 9999001002202
+    Private Const LcAssetHead As Double = 9999001002203
+    Private Const LcLiabilityHead As Double = 9999001002204
 
     <Fact>
     Public Sub BillsLimitsAreSetUnderABillsControl()
@@ -55,6 +59,48 @@ Public Class BillsJobTests
             .Acno = OpenAccountAt(Br, "J22 EXPORTER THREE"), .limittype = EnumClass.BillLimitType.ChequeLimit, .RenewalDate = #12/31/2027#, .Operator1 = 1}
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0098") & "|", bad.ErrorStr)
+    End Sub
+
+    <Fact>
+    Public Sub ALetterOfCreditIsOpenedWithItsContraEntries()
+        Client.Run(AddressOf LcScenario)
+    End Sub
+
+    Private Shared Sub LcScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J22 BRANCH")
+        OpenHead(LcAssetHead, "J22 LC CONTRA ASSET", Br)
+        OpenHead(LcLiabilityHead, "J22 LC CONTRA LIABILITY", Br)
+        Dim control As New bLcControl
+        If Not control.GetRecord("INR") Then
+            control = New bLcControl With {.Currency = "INR", .ContralAssetGLAcNo = LcAssetHead, .ContraLiabilityGLAcNo = LcLiabilityHead,
+                .Entry_Operator = "1", .EntryDate = WorkingDate}
+            Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+
+        Dim ca As Double = OpenAccountAt(Br, "J22 IMPORTER", 24)
+        Dim lc As New bLCMaster With {.BranchCode = Br, .LCDate = WorkingDate, .AcNo = ca, .Amount = 100000, .ModuleId = EnumClass.LC_Module_Type.LC,
+            .BeneficiaryName = "J22 SUPPLIER", .LCExpiryDate = WorkingDate.AddMonths(3), .PlaceofExpiry = "MUMBAI", .Entry_Operator = 1, .EntryDate = WorkingDate}
+        Assert.True(lc.IsValid())
+        Assert.True(lc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim msg As String = ""
+        Assert.True(New bLCMaster().PassRecord(Br, lc.LCNo, EnumClass.LC_Module_Type.LC_Account_Open, 2, WorkingDate, 3, msg), msg)
+
+        Dim opened As New bLCMaster
+        Assert.True(opened.GetRecord(lc.LCNo, EnumClass.LC_Module_Type.LC_Account_Open))
+        Assert.Equal(1, opened.Authorised)
+        Assert.Equal(100000.0, opened.RemAmount)
+        ' The contra pair, posted authorised by the pass: Dr the asset head, Cr the liability head.
+        Dim contra As DataTable = Rows("select acno, crdr, amount, authorised from dailytransactions where particulars = 'LC No. " &
+            lc.LCNo & "' and branchcode = " & Br & " order by crdr desc")
+        Assert.Equal(2, contra.Rows.Count)
+        Assert.Equal(LcAssetHead, CDbl(contra.Rows(0)("acno")))
+        Assert.Equal(CInt(EnumClass.TransactionNatureEnum.Debit), CInt(contra.Rows(0)("crdr")))
+        Assert.Equal(LcLiabilityHead, CDbl(contra.Rows(1)("acno")))
+        For Each r As DataRow In contra.Rows
+            Assert.Equal(100000D, CDec(r("amount")))
+            Assert.Equal(1, CInt(r("authorised")))
+        Next
     End Sub
 
 End Class
