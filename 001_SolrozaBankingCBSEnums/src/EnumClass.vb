@@ -3084,8 +3084,8 @@ Public Class EnumClass
         Amendment = 1
         Cancellation
         Retirement
-        LC
-        LG
+        LC = 0
+        LG = 5
         Custom
         AmdBook
         CanBook
@@ -5235,7 +5235,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum TrueFalseEnum
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum TypeCodeEnum
