@@ -95,3 +95,26 @@ CREATE TABLE CustomerCards (
   PRIMARY KEY (CardNumber)
 )
 GO
+
+-- Accounts marked inactive for a period, one row a marking (bInActiveAccountHistory): Status 0 pending,
+-- 1 held for reversal, 2 rejected; numbered by dInActiveAccountHistory.InsertUpdateRecord.
+CREATE TABLE InActiveAccountHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  BranchCode int,
+  InActiveFrom datetime,
+  InActiveUpTo datetime,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  Status smallint,
+  AuthoDate datetime,
+  InActivePattern varchar(20),
+  InActiveSubPattern varchar(20),
+  InActiveCharges money,
+  ServiceTaxVoucherInfo varchar(2000),
+  SysCalcInActiveCharges money,
+  PRIMARY KEY (Auto)
+)
+GO

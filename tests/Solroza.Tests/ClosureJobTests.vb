@@ -5,7 +5,8 @@ Imports Solroza.Banking.CBS.Enums
 ' J25 account closure, run as the client runs it on the SQL Server stand-in: two SB accounts of
 ' branch 1, each credited 1000 from a GL head; the first closed by cash, the second by transfer to
 ' the head (a transfer to itself refused), each closing passed by the checker: status closed and
-' balance 0.
+' balance 0. An SB account marked inactive to 31-Dec (an end before the working date refused), the
+' marking passed, then marked for reversal and the reversal passed: the account is regular again.
 Public Class ClosureJobTests
 
     Private Const Head As Double = 9999001002501
@@ -45,6 +46,39 @@ Public Class ClosureJobTests
             Assert.Equal(1S, closed.IsClosingAuthorised)
             Assert.Equal(0D, closed.AccountMaster.ClearBalance)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AnAccountIsMarkedInactiveAndRevived()
+        Client.Run(AddressOf InactiveScenario)
+    End Sub
+
+    Private Shared Sub InactiveScenario()
+        CreatePostingProcedures()
+        OpenHead(Head, "J25 CLOSING SETTLEMENTS")
+        SetPassingLimit(9, 100000D)
+        Dim supervisor As Integer = Checker()
+        Dim acno As Double = OpenSb("MEENA PILLAI", supervisor)
+
+        Dim early As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1, .InActiveFrom = #11/30/2026#, .InActiveUpTo = #12/1/2026#}
+        Assert.False(early.IsValid())
+        Assert.Equal(early.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0925") & "|", early.ErrorStr)
+        Dim mark As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1, .InActiveFrom = WorkingDate, .InActiveUpTo = #12/31/2026#, .Operator_Renamed = 1}
+        Assert.True(mark.IsValid(), mark.ErrorStr)
+        Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim marked As New bAccounts
+        Assert.True(marked.GetRecord(acno))
+        Assert.Equal(EnumClass.AccountStatusEnum.Inactive, marked.Status)
+
+        ' The checker passes it from the branch's list, then the reversal from the reversal list.
+        Dim auto As Integer = CInt(New bInActiveAccountHistory().GetListForAuthorisation(1, supervisor).Select("acno = " & acno)(0)("auto"))
+        Assert.True(New bInActiveAccountHistory().PassReject(auto, supervisor, EnumClass.TransactionPassRejectEnum.Pass, 3))
+        Assert.True(New bInActiveAccountHistory().MarkForReversal(auto))
+        Assert.Single(New bInActiveAccountHistory().GetListForReversalAuthorisation(1).Select("acno = " & acno))
+        Assert.True(New bInActiveAccountHistory().PassReject(auto, supervisor, EnumClass.TransactionPassRejectEnum.Pass, 3))
+        Dim revived As New bAccounts
+        Assert.True(revived.GetRecord(acno))
+        Assert.Equal(EnumClass.AccountStatusEnum.Regular, revived.Status)
     End Sub
 
     ' Branch 9999, the head office, whose working date the closing's pass posts on (FetchWorkingDate(0)):
