@@ -23,7 +23,11 @@ Partial Public Module Rewrite
                 If k < l.Count AndAlso l(k).Is("INDEX") Then CreateIndex(l, k)
             Case "ALTER"
                 If l.Count > 3 AndAlso l(1).Is("TABLE") Then AlterTable(l)
-                If l.Count > 1 AndAlso l(1).Is("VIEW") Then l(0) = Raw("CREATE OR REPLACE")
+                If l.Count > 1 AndAlso l(1).Is("VIEW") Then   ' dropped and made again: OR REPLACE can't change a column's type
+                    Dim a = Find(l, 2, "AS")
+                    l(0) = Raw("CREATE")
+                    If a > 2 Then l.InsertRange(0, {Raw("DROP VIEW IF EXISTS")}.Concat(l.GetRange(2, a - 2)).Concat({Raw(";")}).ToList())
+                End If
         End Select
     End Sub
 
