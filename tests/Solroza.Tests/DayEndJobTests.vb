@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' stand-in with the database folder's starting data (bank and branch 1 working on 14-Dec-2026).
 ' The day end runs on a branch of its own (26) with two transfer batches, one left unpassed; the
 ' day begin moves the whole bank past a holiday on 15-Dec, so that scenario puts the bank and the
-' branches back on 14-Dec, open, when it ends, on the database of its own it runs on.
+' branches back on 14-Dec, open, when it ends, on the database of its own it runs on; so does the day
+' begin from 31-Dec, which opens January's transaction table and copies December's month-end balances.
 Public Class DayEndJobTests
 
     Private Const Branch As Integer = 26
@@ -90,11 +91,46 @@ Public Class DayEndJobTests
         End Try
     End Sub
 
+    ' From the last day of the month the day begin opens the new month: its transaction table, and
+    ' the month-end balance copies of the old month (the bank and the branches back on 14-Dec after).
+    <Fact>
+    Public Sub TheDayBeginAtMonthEndOpensTheNewMonth()
+        Client.Run(AddressOf MonthEndScenario, "cbsdaybegin")
+    End Sub
+
+    Private Shared Sub MonthEndScenario()
+        Prepare()
+        Dim lastTrn As New bBranchMaster
+        Assert.True(lastTrn.GetRecord(1))
+        Dim monthEnd As Date = #12/31/2026#
+        Try
+            Dim bank As New bBankParameters
+            Assert.True(bank.GetRecord())
+            bank.WorkingDate = monthEnd
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            SetBranch(1, monthEnd, Nothing)
+            SetBranch(Branch, monthEnd, Nothing)
+            CloseBranch(monthEnd)
+            SetBankLock(1)
+            Dim newDate, oldDate As Date
+            Dim begin As New bDayBegin With {.UserId = 1, .NodeID = 3}
+            Assert.True(begin.DayBegin(newDate, oldDate), begin.ErrorMessage)
+            Assert.Equal(#1/1/2027#, newDate)
+            Dim db As New dDayBegin
+            Assert.True(db.CheckTableExists("TrnJan2027"))
+            For Each name As String In {"GLPLDec2026", "MasterDec2026", "DepositDec2026"}
+                Assert.True(db.CheckTableExists(name), name)
+            Next
+        Finally
+            Restore(lastTrn.LastTrnDate)
+        End Try
+    End Sub
+
     ' The branch's day end once nothing is left unpassed: the branch is locked.
-    Private Shared Sub CloseBranch()
+    Private Shared Sub CloseBranch(Optional ByVal day As Date = #12/14/2026#)
         Dim dayEnd As New bBranchDayEnd
         Dim canGoAhead As Boolean
-        Assert.Equal("", dayEnd.GetUnAuthorisedList(Branch, canGoAhead, WorkingDate))
+        Assert.Equal("", dayEnd.GetUnAuthorisedList(Branch, canGoAhead, day))
         Assert.True(canGoAhead)
         Assert.True(dayEnd.DoBranchDayEnd(Branch, 1), dayEnd.ErrorStr)
         Dim closed As New bBranchMaster
