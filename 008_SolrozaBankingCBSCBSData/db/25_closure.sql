@@ -78,3 +78,26 @@ CREATE TABLE IntAppliedDetails (
 GO
 
 -- Cards issued on an account, which a closing marks closed (dCustomerCards.UpdateStatusByAccountNumber): CustomerCards, in 28_cards.sql.
+
+-- Accounts marked inactive for a period, one row a marking (bInActiveAccountHistory): Status 0 pending,
+-- 1 held for reversal, 2 rejected; numbered by dInActiveAccountHistory.InsertUpdateRecord.
+CREATE TABLE InActiveAccountHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  BranchCode int,
+  InActiveFrom datetime,
+  InActiveUpTo datetime,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  Status smallint,
+  AuthoDate datetime,
+  InActivePattern varchar(20),
+  InActiveSubPattern varchar(20),
+  InActiveCharges money,
+  ServiceTaxVoucherInfo varchar(2000),
+  SysCalcInActiveCharges money,
+  PRIMARY KEY (Auto)
+)
+GO
