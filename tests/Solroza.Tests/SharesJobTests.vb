@@ -94,7 +94,14 @@ Public Class SharesJobTests
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = br
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        ' A term loan is passed with its loan details (the pass starts its schedule from them).
+        If ac.BaseType = 5 Then
+            Assert.True(New bLoanDetails With {.Acno = ac.AcNo, .BranchCode = br, .Principle = 200000D, .NumberOfInst = 12,
+                .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 16667D, .FirstInstDate = WorkingDate.AddMonths(1),
+                .NextInstDate = WorkingDate.AddMonths(1), .LoanMaturityDate = WorkingDate.AddMonths(12)}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
         Dim pass As New bAccounts With {.Supervisor = Officer(), .AuthoNode = 3}
+        pass.NewAccountInitialise()
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
     End Function
