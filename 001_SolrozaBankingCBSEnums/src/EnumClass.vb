@@ -1072,7 +1072,7 @@ Public Class EnumClass
         BaseCA
         gClientDeposits
         SavingAccounts = 2
-        BorrowingAccounts = 75
+        BorrowingAccounts = 74
         All
         BorrowerAccount
         GeneralLedgerAccount
