@@ -946,7 +946,7 @@ Public Class bRTGSOutTransactions
             If bankName = "" Then bankName = "XYZB"
             ' PadLeft only widens, so a running number above 999999 makes the UTR longer instead
             ' of being cut.
-            GetUTRNo = bankName + "H" & Right(mvarTrnDate.Year.ToString(), 2) & mvarTrnDate.DayOfYear.ToString.PadLeft(3, "0") & objData.NextNumber(RunningNumbersEnum.UTRNO_24).ToString.PadLeft(6, "0")
+            GetUTRNo = bankName + "H" & Right(mvarTrnDate.Year.ToString(), 2) & mvarTrnDate.DayOfYear.ToString.PadLeft(3, "0") & objData.NextNumber(RunningNumbersEnum.NEFTUTRNO).ToString.PadLeft(6, "0")
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
