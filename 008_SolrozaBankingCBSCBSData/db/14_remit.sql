@@ -284,3 +284,42 @@ CREATE TABLE PayOrderTransactions (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- Outward RTGS/NEFT transfers (RTGSOutTransactions, first made in 06_accounts.sql) as bRTGSOutTransactions
+-- writes them: keyed by branch and the branch's reference number (it writes no Auto).
+ALTER TABLE RTGSOutTransactions DROP COLUMN Auto
+GO
+ALTER TABLE RTGSOutTransactions ADD BranchRefNo bigint NOT NULL, Type smallint, UTRNO varchar(22), RefAcNo numeric(18,0),
+  TrnDate datetime, ChequeNo int, ChequeAlpha varchar(6), ChequeDate datetime, Particulars1 varchar(100), Particulars2 varchar(100),
+  Particulars3 varchar(100), Particulars4 varchar(100), RecBankCode varchar(11), BenfAcno varchar(35), BenfAcType smallint,
+  ChargeCode varchar(10), ChargesNo smallint, ChargesAmt money, BenfDetails1 varchar(100), BenfDetails2 varchar(100),
+  BenfDetails3 varchar(100), BenfDetails4 varchar(100), BankRemarks1 varchar(100), BankRemarks2 varchar(100),
+  BankRemarks3 varchar(100), BankRemarks4 varchar(100), BankRemarks5 varchar(100), BankRemarks6 varchar(100),
+  EntryOpr int, EntryNode int, EntryTime datetime, AuthoOpr int, AuthoNode int, AuthoTime datetime, MessageCreated smallint,
+  MessageSent smallint, MessageSentTime datetime, MessageSentOpr int, DailyScrollID int, ValueDate datetime,
+  CurrencyCode varchar(10), SenderDetails1 varchar(100), SenderDetails2 varchar(100), SenderDetails3 varchar(100),
+  SenderDetails4 varchar(100), MessageType smallint, RelatedRef varchar(35), RTGSMsgType varchar(10), OrdAcType smallint,
+  StatusDate datetime, Returned smallint, RetDate datetime, RetReason varchar(100), Approved smallint, Prevrefno bigint,
+  SenderToRecInfo1 varchar(100), SenderToRecInfo2 varchar(100), SenderToRecInfo3 varchar(100), SenderToRecInfo4 varchar(100),
+  SenderToRecInfo5 varchar(100), SenderToRecInfo6 varchar(100), ActualUTRNo varchar(22), PRIMARY KEY (BranchCode, BranchRefNo)
+GO
+
+-- RTGS/NEFT holidays and charge patterns by hour, as dRTGSOutTransactions.GetRTGSParameter reads them.
+IF OBJECT_ID('RTGSHolidayMaster') IS NULL
+CREATE TABLE RTGSHolidayMaster (
+  Auto int IDENTITY(1,1) PRIMARY KEY,
+  HolidayDate datetime,
+  RTGSType smallint,
+  Status smallint
+)
+GO
+IF OBJECT_ID('RTGSChargesPattern') IS NULL
+CREATE TABLE RTGSChargesPattern (
+  Auto int IDENTITY(1,1) PRIMARY KEY,
+  ChargesNo smallint,
+  ChargeCode varchar(10),
+  FromTime int,
+  ToTime int,
+  Status smallint
+)
+GO

@@ -61,8 +61,8 @@ Public Class BrivoToTests
     Private Const InHead As Double = 9999001002801
     Private Const PoolHead As Double = 9999001002802
     ' The code reads an account's branch and type from a 13-digit number (gBranchCode, gBaseType): the
-    ' file is posted at the four-digit branch of the remittance tests.
-    Private Const Br As Integer = 1013
+    ' file is posted at a four-digit branch of its own (its cash-scroll legs stay out of other tests' transfer batches).
+    Private Const Br As Integer = 1028
     ' Kept in the client's application domain between its two scenarios.
     Private Shared sUtr As String
     Private Shared dblSb, dblLoan As Double
@@ -113,7 +113,7 @@ Public Class BrivoToTests
     ' missing import screen enters them: no class of the library writes RTGSNEFTInTrn).
     Private Shared Sub InwardFileScenario()
         CreatePostingProcedures()
-        RemittanceJobTests.CopyBranch(Br, "J13 BRANCH", "J13")
+        RemittanceJobTests.CopyBranch(Br, "J28 BRANCH", "J28")
         OpenHead(InHead, "RTGS INWARD", Br)
         OpenHead(PoolHead, "RTGS POOL", Br)
         Dim inr As New bCurrency

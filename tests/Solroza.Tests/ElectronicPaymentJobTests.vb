@@ -1,3 +1,5 @@
+Imports System.Data
+Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
@@ -6,7 +8,12 @@ Imports Solroza.Banking.CBS.Enums
 ' read back.
 Public Class ElectronicPaymentJobTests
 
+    Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const OtherBankHead As Double = 9999001001401
+    Private Const OutHead As Double = 9999001001402
+    Private Const FundHead As Double = 9999001001403
+    ' A four-digit branch of its own (gBranchCode reads a branch from 13-digit account numbers).
+    Private Const Br As Integer = 1014
 
     <Fact>
     Public Sub RtgsParametersBankMasterAndMessageLog()
@@ -14,27 +21,14 @@ Public Class ElectronicPaymentJobTests
     End Sub
 
     Private Shared Sub MasterScenario()
-        OpenHead(OtherBankHead, "J14 RTGS OTHER BANK CUSTOMERS")
-        ' The parameter screen loads the active row (if any) before it saves the new one.
-        Dim p As New bRTGSParameter
-        p.GetRecord()
-        p.RTGSMinLimit = 200000 : p.OtherCustGLAcNo = CLng(OtherBankHead) : p.AllowRTGS = True : p.AllowNEFT = True
-        p.UpperTimeLimit = 30 : p.ClassIIIExpRemDays = 7 : p.Entry_Operator = "1" : p.EntryNode = 3
-        p.EntryDate = #12/14/2026# : p.RTGSTime = "16:30" : p.NEFTTime = "18:00"
-        Assert.True(p.InsertUpdateRecord())
+        SaveParameters()
         Dim active As New bRTGSParameter
         Assert.True(active.GetRecord())
         Assert.Equal(CLng(OtherBankHead), active.OtherCustGLAcNo)
         Assert.Equal("J14 RTGS OTHER BANK CUSTOMERS", active.OtherCustGLAcName)
         Assert.True(active.AllowNEFT)
 
-        For Each ifsc As String In {"J14B0000001", "J14B0000002"}
-            Dim bank As New bRTGSBankMaster
-            If bank.GetRecord(ifsc) Then Continue For
-            bank = New bRTGSBankMaster With {.BankCode = ifsc, .BankName = "J14 BANK", .BranchName = "BRANCH " & ifsc.Substring(10),
-                .AllowRTGS = 1, .AllowNEFT = 1, .centre = "PUNE", .state = "MH"}
-            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bank.ErrorStr)
-        Next
+        BankMaster()
         Dim found As New bRTGSBankMaster
         Assert.True(found.GetRecord("J14B0000002"))
         Assert.Equal("BRANCH 2", found.BranchName)
@@ -50,5 +44,109 @@ Public Class ElectronicPaymentJobTests
         Assert.Equal("J14 NEFT OUTWARD", back.Message)
     End Sub
 
+
+    Private Class Db
+        Inherits DataCommon
+        Public Function Table(ByVal sql As String) As DataTable
+            Return OpenDataTable(sql)
+        End Function
+    End Class
+
+    ' The parameter screen loads the active row (if any) before it saves the new one.
+    Private Shared Sub SaveParameters()
+        OpenHead(OtherBankHead, "J14 RTGS OTHER BANK CUSTOMERS")
+        Dim p As New bRTGSParameter
+        p.GetRecord()
+        p.RTGSMinLimit = 200000 : p.OtherCustGLAcNo = CLng(OtherBankHead) : p.AllowRTGS = True : p.AllowNEFT = True
+        p.UpperTimeLimit = 30 : p.ClassIIIExpRemDays = 7 : p.Entry_Operator = "1" : p.EntryNode = 3
+        p.EntryDate = WorkingDate : p.RTGSTime = "16:30" : p.NEFTTime = "18:00"
+        Assert.True(p.InsertUpdateRecord())
+    End Sub
+
+    ' Two IFSC codes that take RTGS and NEFT, entered once.
+    Private Shared Sub BankMaster()
+        For Each ifsc As String In {"J14B0000001", "J14B0000002"}
+            Dim bank As New bRTGSBankMaster
+            If bank.GetRecord(ifsc) Then Continue For
+            bank = New bRTGSBankMaster With {.BankCode = ifsc, .BankName = "J14 BANK", .BranchName = "BRANCH " & ifsc.Substring(10),
+                .AllowRTGS = 1, .AllowNEFT = 1, .centre = "PUNE", .state = "MH"}
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bank.ErrorStr)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OutwardNeftFromAnSbAccountIsAuthorisedAndPosted()
+        Client.Run(AddressOf NeftScenario)
+    End Sub
+
+    ' Two outward NEFT transfers from an SB account of a four-digit branch (the branch with its BIC code and Class III certificate, the RTGS out head in the currency), entered by the
+    ' admin and authorised by the checker, which posts Dr SB / Cr RTGS out head as passed legs; the admin can't authorise
+    ' his own entry; the message of the first is logged.
+    Private Shared Sub NeftScenario()
+        CreatePostingProcedures()
+        SaveParameters()
+        BankMaster()
+        RemittanceJobTests.CopyBranch(Br, "J14 BRANCH", "J14")
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddDays(1)
+        Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim checker As Integer = ClientSetup.Checker()
+        SetPassingLimit(1, 100000D, Br)
+        SetPassingLimit(9, 100000D, Br)
+        OpenHead(OutHead, "J14 RTGS OUTWARD", Br)
+        OpenHead(FundHead, "J14 FUNDING", Br)
+        Dim inr As New bCurrency
+        Assert.True(inr.GetRecord("INR"))
+        If inr.RTGSOutAcNo <> CLng(OutHead) Then
+            inr.RTGSOutAcNo = CLng(OutHead)
+            Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        RemittanceJobTests.FirstEntryByTransfer()
+        ' One SB account, funded once by transfer: a transfer's legs carry a cash scroll number, which a later
+        ' transfer batch of the branch with the same number would take up.
+        Dim sb As Double = New bAccounts().GetLastAccountNo(Br, 10)
+        If sb = 0 Then
+            sb = RemittanceJobTests.OpenSb("MEENA IYER", Br)
+            Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, RemittanceJobTests.Transfer(FundHead, sb, 50000D, Nothing, Br), Br), fund.ErrorStr)
+        End If
+
+        Dim refs As New List(Of Long)
+        For Each t In {Tuple.Create("J14B0000001", 3000D), Tuple.Create("J14B0000002", 2000D)}
+            Dim neft As New bRTGSOutTransactions With {.Type = 1, .BranchCode = Br, .TrnDate = WorkingDate, .DrAcno = sb, .TransAmount = t.Item2,
+                .RecBankCode = t.Item1, .BenfAcno = "556677" & t.Item1.Substring(10), .BenfDetails1 = "KAVITA NAIR", .MessageType = 2,
+                .Particulars1 = "NEFT TO KAVITA NAIR", .EntryOpr = 1, .EntryNode = 3, .CurrencyCode = "INR", .ValueDate = WorkingDate}
+            ' The screen's text boxes give "" for what is left empty (the class trims each one it saves).
+            For Each f In GetType(bRTGSOutTransactions).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanWrite)
+                If f.GetValue(neft) Is Nothing Then f.SetValue(neft, "")
+            Next
+            neft.BranchRefNo = neft.GetNextReferenceNumber(Br)
+            Assert.True(neft.IsValid(False), neft.ErrorStr)
+            Assert.True(neft.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            refs.Add(neft.BranchRefNo)
+        Next
+        ' The maker can't authorise his own transfer.
+        Dim own As New bRTGSOutTransactions
+        Assert.False(own.PassReturnReject(EnumClass.TransactionPassRejectEnum.Pass, Br, refs(0), 3, 1))
+        Assert.Equal("Entry operator and authoriser can not be same.", own.ErrorStr)
+        For Each ref As Long In refs
+            Dim autho As New bRTGSOutTransactions
+            Assert.True(autho.PassReturnReject(EnumClass.TransactionPassRejectEnum.Pass, Br, ref, 3, checker), autho.ErrorStr)
+        Next
+
+        Dim done As New bRTGSOutTransactions
+        Assert.True(done.GetRecord(Br, refs(0)))
+        Assert.Equal(CByte(1), done.Authorised)
+        Assert.True(done.DailyScrollID > 0)
+        ' Its two legs, passed, in the scroll the transfer keeps: Dr the SB account, Cr the RTGS out head.
+        Dim legs As DataTable = New Db().Table("SELECT AcNo, Amount, Authorised FROM DailyTransactions WHERE BranchCode = " & Br & " AND ScrollID = " & done.DailyScrollID & " AND VoucherTakenFrom = " & CInt(EnumClass.ModuleTypesEnum.RTGSOut_42) & " AND AcNo IN (" & sb & ", " & OutHead & ") ORDER BY AcNo")
+        Assert.Equal({sb, OutHead}, legs.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
+        Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(3000D, CDec(r("Amount"))))
+        Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("Authorised"))))
+        Dim log As New bRTGSNEFTMsgLog With {.TrnDate = WorkingDate, .Type = 2, .sourceType = 1, .Message = done.UTRNO}
+        Assert.True(log.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bRTGSNEFTMsgLog().GetRecord(log.Auto))
+    End Sub
 
 End Class

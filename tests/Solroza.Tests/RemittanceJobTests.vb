@@ -178,11 +178,12 @@ Public Class RemittanceJobTests
 
     ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher, other
     ' remittance details a pay order.
-    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails) As Integer
-        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+    Friend Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails,
+                                    Optional ByVal branch As Integer = Br) As Integer
+        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, branch)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, branch)
         If dd IsNot Nothing Then
             ' The draft's details are saved with the voucher at data entry.
             cr.VoucherType = If(dd.ModuleType = EnumClass.ModuleTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PayOrder)
@@ -196,8 +197,9 @@ Public Class RemittanceJobTests
         Return dr.ScrollID
     End Function
 
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal,
+                                    Optional ByVal branch As Integer = Br) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = branch, .TrnDate = WorkingDate,
             .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J13 REMITTANCE", .OperatorID = 1, .EntryNode = 3}
@@ -206,7 +208,7 @@ Public Class RemittanceJobTests
 
 
     ' Savings accounts (type 10) may take their first entry by transfer.
-    Private Shared Sub FirstEntryByTransfer()
+    Friend Shared Sub FirstEntryByTransfer()
         Dim sb As New bAccountType
         Assert.True(sb.GetRecord(10, "INR"))
         If sb.FirstEntryTrfAllowed = 1 Then Return
@@ -214,7 +216,6 @@ Public Class RemittanceJobTests
         Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' An authorised customer with a passed SB account (type 10) of branch 1.
     ' A branch entered once as a copy of branch 1 (the head office is branch 9999: the code reads branch 0 as 9999).
     Friend Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
         Dim b As New bBranchMaster
@@ -224,21 +225,22 @@ Public Class RemittanceJobTests
         Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    Private Shared Function OpenSb(ByVal name As String) As Double
+    ' An authorised customer with a passed SB account (type 10) of the branch.
+    Friend Shared Function OpenSb(ByVal name As String, Optional ByVal branch As Integer = Br) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = branch, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(Br, 10)
-        ac.AcNo = If(last = 0, Br * 1000000000L + 10000001L, last + 1)
-        ac.BranchCode = Br : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        Dim last As Long = ac.GetLastAccountNo(branch, 10)
+        ac.AcNo = If(last = 0, branch * 1000000000L + 10000001L, last + 1)
+        ac.BranchCode = branch : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = branch
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
