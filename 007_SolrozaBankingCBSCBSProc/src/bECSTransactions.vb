@@ -200,7 +200,7 @@ Public Class bECSTransactions
                 ECSTransAmount = IIf(IsDBNull(.Rows(0).Item("ECSTransAmount")), 0, .Rows(0).Item("ECSTransAmount"))
                 IsCreditGiven = IIf(IsDBNull(.Rows(0).Item("IsCreditGiven")), 0, .Rows(0).Item("IsCreditGiven"))
                 FileCreated = IIf(IsDBNull(.Rows(0).Item("FileCreated")), 0, .Rows(0).Item("FileCreated"))
-                FileCreateDate = IIf(IsDBNull(.Rows(0).Item("FileCreateDate")), 0, .Rows(0).Item("FileCreateDate"))
+                FileCreateDate = IIf(IsDBNull(.Rows(0).Item("FileCreateDate")), DBNull.Value, .Rows(0).Item("FileCreateDate"))
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
                 Opr = IIf(IsDBNull(.Rows(0).Item("Opr")), 0, .Rows(0).Item("Opr"))
                 Spr = IIf(IsDBNull(.Rows(0).Item("Spr")), 0, .Rows(0).Item("Spr"))
