@@ -323,3 +323,55 @@ CREATE TABLE RTGSChargesPattern (
   Status smallint
 )
 GO
+
+-- ECS debit mandates on an account (bECSMANDATE; the server numbers Auto, MandateNo runs per account) and
+-- the ECS debit rows of a client's file (bECSTransactions; Auto is max + 1).
+CREATE TABLE ECSMandate (
+  Auto int IDENTITY(1,1) PRIMARY KEY,
+  BranchCode int,
+  AcNo numeric(18,0),
+  MandateNo smallint,
+  EffectiveDate datetime,
+  ValidUpTo datetime,
+  LimitAmount money,
+  UserNumber int,
+  UserName varchar(100),
+  PaymentType smallint,
+  ChargesPattern int,
+  ChargesAmt money,
+  Remarks varchar(255),
+  Opr smallint,
+  Spr smallint,
+  Authorised smallint,
+  Status smallint,
+  TotalAmtDr money,
+  LastDrDate datetime,
+  EntryNode smallint,
+  AuthoNode smallint,
+  ECSFreq smallint,
+  ECSExecutionDate datetime,
+  DelOpr smallint,
+  DelSpr smallint,
+  DelAuthorised smallint,
+  DelDate datetime
+)
+GO
+CREATE TABLE ECSTransactions (
+  Auto int NOT NULL PRIMARY KEY,
+  BranchCode int,
+  AcNo numeric(18,0),
+  ECSClientAuto int,
+  SrNo int,
+  ECSTrnDate datetime,
+  ECSTransAmount money,
+  IsCreditGiven tinyint,
+  FileCreated tinyint,
+  FileCreateDate datetime,
+  Status int,
+  Opr int,
+  Spr int,
+  Authorised tinyint,
+  CRDr smallint,
+  DepNo int
+)
+GO

@@ -74,6 +74,59 @@ Public Class ElectronicPaymentJobTests
         Next
     End Sub
 
+    ' The branch's one SB account, opened and funded once by transfer: the transfers of this branch post legs
+    ' with a cash scroll number, which a later transfer batch of the branch with the same number would take up.
+    Private Shared Function FundedSb() As Double
+        RemittanceJobTests.CopyBranch(Br, "J14 BRANCH", "J14")
+        SetPassingLimit(9, 100000D, Br)
+        Dim sb As Double = New bAccounts().GetLastAccountNo(Br, 10)
+        If sb <> 0 Then Return sb
+        OpenHead(FundHead, "J14 FUNDING", Br)
+        RemittanceJobTests.FirstEntryByTransfer()
+        sb = RemittanceJobTests.OpenSb("MEENA IYER", Br)
+        Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, RemittanceJobTests.Transfer(FundHead, sb, 50000D, Nothing, Br), Br), fund.ErrorStr)
+        Return sb
+    End Function
+
+    <Fact>
+    Public Sub AnEcsMandateIsPassedAndItsDebitFileEntered()
+        Client.Run(AddressOf EcsScenario)
+    End Sub
+
+    ' An ECS debit mandate of an insurance company on the SB account, entered and passed by the checker (the
+    ' account's active mandates list it), and the company's file of two debits under it entered and passed.
+    Private Shared Sub EcsScenario()
+        CreatePostingProcedures()
+        Dim sb As Double = FundedSb()
+        Dim checker As Short = CShort(ClientSetup.Checker())
+        Dim m As New bECSMANDATE With {.BranchCode = Br, .AcNo = CDec(sb), .EffectiveDate = WorkingDate, .ValidUpTo = WorkingDate.AddYears(1),
+            .LimitAmount = 5000D, .UserNumber = 1401, .UserName = "J14 INSURANCE CO", .PaymentType = 1, .ECSFreq = 1, .Opr = 1, .EntryNode = 3}
+        m.MandateNo = m.GenerateMandateNo()
+        Assert.True(m.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(m.GetRecord("select * from ecsmandate where acno = " & sb & " and mandateno = " & m.MandateNo))
+        m.Authorised = 1 : m.Spr = checker : m.AuthoNode = 3
+        Assert.True(m.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim active As DataTable = New dECSMANDATE().GetEcsMandateRecord(CLng(sb))
+        Assert.Contains(m.MandateNo, active.Rows.Cast(Of DataRow).Select(Function(r) CShort(r("MandateNo"))))
+
+        Dim autos As New List(Of Integer)
+        For Each amount As Decimal In {1200D, 800D}
+            Dim d As New bECSTransactions With {.BranchCode = Br, .AcNo = sb, .ECSClientAuto = m.Auto_Renamed, .SrNo = autos.Count + 1,
+                .ECSTrnDate = WorkingDate, .ECSTransAmount = amount, .CRDr = EnumClass.TransactionNatureEnum.Debit, .Opr = 1}
+            Assert.True(d.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            autos.Add(d.Auto)
+        Next
+        For Each auto As Integer In autos
+            Dim d As New bECSTransactions
+            Assert.True(d.GetRecord("select * from ecstransactions where auto = " & auto))
+            d.Authorised = 1 : d.Spr = checker
+            Assert.True(d.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        Dim file As DataTable = New bECSTransactions().GetList("select * from ecstransactions where authorised = 1 and ecsclientauto = " & m.Auto_Renamed)
+        Assert.Equal({1200D, 800D}, file.Rows.Cast(Of DataRow).OrderBy(Function(r) CInt(r("SrNo"))).Select(Function(r) CDec(r("ECSTransAmount"))).ToArray())
+    End Sub
+
     <Fact>
     Public Sub OutwardNeftFromAnSbAccountIsAuthorisedAndPosted()
         Client.Run(AddressOf NeftScenario)
@@ -86,30 +139,19 @@ Public Class ElectronicPaymentJobTests
         CreatePostingProcedures()
         SaveParameters()
         BankMaster()
-        RemittanceJobTests.CopyBranch(Br, "J14 BRANCH", "J14")
+        Dim sb As Double = FundedSb()
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(Br))
         branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddDays(1)
         Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim checker As Integer = ClientSetup.Checker()
         SetPassingLimit(1, 100000D, Br)
-        SetPassingLimit(9, 100000D, Br)
         OpenHead(OutHead, "J14 RTGS OUTWARD", Br)
-        OpenHead(FundHead, "J14 FUNDING", Br)
         Dim inr As New bCurrency
         Assert.True(inr.GetRecord("INR"))
         If inr.RTGSOutAcNo <> CLng(OutHead) Then
             inr.RTGSOutAcNo = CLng(OutHead)
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        RemittanceJobTests.FirstEntryByTransfer()
-        ' One SB account, funded once by transfer: a transfer's legs carry a cash scroll number, which a later
-        ' transfer batch of the branch with the same number would take up.
-        Dim sb As Double = New bAccounts().GetLastAccountNo(Br, 10)
-        If sb = 0 Then
-            sb = RemittanceJobTests.OpenSb("MEENA IYER", Br)
-            Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-            Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, RemittanceJobTests.Transfer(FundHead, sb, 50000D, Nothing, Br), Br), fund.ErrorStr)
         End If
 
         Dim refs As New List(Of Long)
