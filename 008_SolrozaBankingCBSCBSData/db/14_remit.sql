@@ -375,3 +375,49 @@ CREATE TABLE ECSTransactions (
   DepNo int
 )
 GO
+
+-- Lost drafts and stopped pay orders, one row per remittance batch of the branch (bDraftLost; BatchNo from
+-- BranchMaster.LastRemitTransNo, TrnIndicator the operation).
+CREATE TABLE DraftLost (
+  BranchCode int NOT NULL,
+  BatchNo int NOT NULL,
+  BranchName varchar(100),
+  DDMTTT varchar(2),
+  subTrCode varchar(5),
+  DraftCode numeric(18,0),
+  AlphaSeries varchar(6),
+  InstrumentNumber int,
+  IssueDate datetime,
+  TransactionDate datetime,
+  LostDate datetime,
+  LostBranchCode int,
+  Amount money,
+  Favouring varchar(100),
+  RefNo varchar(30),
+  ProtectionNo int,
+  NoOfPages smallint,
+  DebitAcNo numeric(18,0),
+  ChargesAmount money,
+  SysChargesAmount money,
+  ChgPattern varchar(20),
+  ChgSubPattern varchar(20),
+  ServiceTaxVoucherInfo varchar(1000),
+  Remarks varchar(255),
+  Remark1 varchar(255),
+  Remark2 varchar(255),
+  Operator int,
+  Supervisor int,
+  TrnIndicator smallint,
+  Valid smallint,
+  Status smallint,
+  isLostDDAuthorised smallint,
+  IsReversed smallint,
+  IsReverseAuthorised smallint,
+  ReversalDate datetime,
+  ReversalOperator int,
+  ReversalSupervisor int,
+  ByBank_Party smallint,
+  CashierAuto int,
+  PRIMARY KEY (BranchCode, BatchNo)
+)
+GO

@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 ' J13 remittances, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026): the DD payable head with its remittance parameters,
 ' a range of DD leaves taken into HO stock, sent to branch 1 and received; two drafts issued from an SB
-' account by transfer and passed, the first paid.
+' account by transfer and passed, the first paid, the second reported lost.
 Public Class RemittanceJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -77,6 +77,23 @@ Public Class RemittanceJobTests
         Assert.True(check.GetRecordForDDNo(Br, Series, first))
         Assert.Equal(5000D, check.Amount)
         Assert.False(New bDDPaid().GetRecordForDDNo(Br, Series, first + 1))
+
+        ' The second is reported lost at branch 1; an entry without the branch where it was lost is refused.
+        Dim lost As New bDraftLost With {.BranchCode = Br, .alphaseries = Series, .InstrumentNumber = first + 1, .Amount = 5000D,
+            .Favouring = "KIRAN TRADERS", .IssueDate = WorkingDate, .TransactionDate = WorkingDate, .LostDate = WorkingDate, .DebitAcno = sb,
+            .OperationType = EnumClass.RemitTransOperationType.IS_LD, .DDBCType = EnumClass.RemittanceParam.III_DDBearerCert, .Operator_Renamed = 1}
+        Assert.False(lost.IsValid())
+        Assert.Equal(lost.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0604"), lost.ErrorStr)
+        lost.ErrorStr = "" : lost.LostBranchCode = 1
+        Assert.True(lost.IsValid(), lost.ErrorStr)
+        Assert.True(lost.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), lost.ErrorStr)
+        Dim back As New bDraftLost With {.OperationType = EnumClass.RemitTransOperationType.IS_LD}
+        Assert.True(back.GetRecord(Series, first + 1, EnumClass.RemittanceParam.III_DDBearerCert))
+        Assert.Equal(1S, back.LostBranchCode)
+        Assert.Equal(5000D, back.Amount)
+        Dim marked As New bTrnRemitDetails
+        Assert.True(marked.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first + 1, WorkingDate, amount))
+        Assert.Equal(CInt(EnumClass.BCPOStatusEnum.IS_LD), CInt(marked.InstrumentStatus))
     End Sub
 
     <Fact>
