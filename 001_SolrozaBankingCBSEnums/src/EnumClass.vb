@@ -1054,8 +1054,8 @@ Public Class EnumClass
         bstCashCredit
         Borrowings
         BranchCash
-        LoanAccounts = 5
-        LoansAndAdvances = 57
+        LoanAccounts
+        LoansAndAdvances
         GLPL
         SecuredAdvances
         StaffLoans
