@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 ' J13 remittances, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026): the DD payable head with its remittance parameters,
 ' a range of DD leaves taken into HO stock, sent to branch 1 and received; two drafts issued from an SB
-' account by transfer and passed, the first paid.
+' account by transfer and passed, the first paid, the second reported lost.
 Public Class RemittanceJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -77,6 +77,23 @@ Public Class RemittanceJobTests
         Assert.True(check.GetRecordForDDNo(Br, Series, first))
         Assert.Equal(5000D, check.Amount)
         Assert.False(New bDDPaid().GetRecordForDDNo(Br, Series, first + 1))
+
+        ' The second is reported lost at branch 1; an entry without the branch where it was lost is refused.
+        Dim lost As New bDraftLost With {.BranchCode = Br, .alphaseries = Series, .InstrumentNumber = first + 1, .Amount = 5000D,
+            .Favouring = "KIRAN TRADERS", .IssueDate = WorkingDate, .TransactionDate = WorkingDate, .LostDate = WorkingDate, .DebitAcno = sb,
+            .OperationType = EnumClass.RemitTransOperationType.IS_LD, .DDBCType = EnumClass.RemittanceParam.III_DDBearerCert, .Operator_Renamed = 1}
+        Assert.False(lost.IsValid())
+        Assert.Equal(lost.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0604"), lost.ErrorStr)
+        lost.ErrorStr = "" : lost.LostBranchCode = 1
+        Assert.True(lost.IsValid(), lost.ErrorStr)
+        Assert.True(lost.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), lost.ErrorStr)
+        Dim back As New bDraftLost With {.OperationType = EnumClass.RemitTransOperationType.IS_LD}
+        Assert.True(back.GetRecord(Series, first + 1, EnumClass.RemittanceParam.III_DDBearerCert))
+        Assert.Equal(1S, back.LostBranchCode)
+        Assert.Equal(5000D, back.Amount)
+        Dim marked As New bTrnRemitDetails
+        Assert.True(marked.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first + 1, WorkingDate, amount))
+        Assert.Equal(CInt(EnumClass.BCPOStatusEnum.IS_LD), CInt(marked.InstrumentStatus))
     End Sub
 
     <Fact>
@@ -178,11 +195,12 @@ Public Class RemittanceJobTests
 
     ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher, other
     ' remittance details a pay order.
-    Private Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails) As Integer
-        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+    Friend Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails,
+                                    Optional ByVal branch As Integer = Br) As Integer
+        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, branch)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, branch)
         If dd IsNot Nothing Then
             ' The draft's details are saved with the voucher at data entry.
             cr.VoucherType = If(dd.ModuleType = EnumClass.ModuleTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PayOrder)
@@ -196,8 +214,9 @@ Public Class RemittanceJobTests
         Return dr.ScrollID
     End Function
 
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal,
+                                    Optional ByVal branch As Integer = Br) As bDailyTransactions
+        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = branch, .TrnDate = WorkingDate,
             .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J13 REMITTANCE", .OperatorID = 1, .EntryNode = 3}
@@ -206,7 +225,7 @@ Public Class RemittanceJobTests
 
 
     ' Savings accounts (type 10) may take their first entry by transfer.
-    Private Shared Sub FirstEntryByTransfer()
+    Friend Shared Sub FirstEntryByTransfer()
         Dim sb As New bAccountType
         Assert.True(sb.GetRecord(10, "INR"))
         If sb.FirstEntryTrfAllowed = 1 Then Return
@@ -214,7 +233,6 @@ Public Class RemittanceJobTests
         Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' An authorised customer with a passed SB account (type 10) of branch 1.
     ' A branch entered once as a copy of branch 1 (the head office is branch 9999: the code reads branch 0 as 9999).
     Friend Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
         Dim b As New bBranchMaster
@@ -224,21 +242,22 @@ Public Class RemittanceJobTests
         Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    Private Shared Function OpenSb(ByVal name As String) As Double
+    ' An authorised customer with a passed SB account (type 10) of the branch.
+    Friend Shared Function OpenSb(ByVal name As String, Optional ByVal branch As Integer = Br) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = branch, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(Br, 10)
-        ac.AcNo = If(last = 0, Br * 1000000000L + 10000001L, last + 1)
-        ac.BranchCode = Br : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        Dim last As Long = ac.GetLastAccountNo(branch, 10)
+        ac.AcNo = If(last = 0, branch * 1000000000L + 10000001L, last + 1)
+        ac.BranchCode = branch : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = branch
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
