@@ -227,7 +227,7 @@ Public Class bFlexiActivate
     Private Sub FillRs()
         Try
             With rsMain
-                .Rows(0).Item("FlexiAcNo") = IIf(IsNothing(FlexiAcNo), 0, FlexiAcNo)
+                .Rows(0).Item("TDLinkAccount") = IIf(IsNothing(FlexiAcNo), 0, FlexiAcNo)
                 .Rows(0).Item("PeriodDaysForFD") = IIf(IsNothing(PeriodDaysForFD), 0, PeriodDaysForFD)
                 .Rows(0).Item("PeriodMonthsForFD") = IIf(IsNothing(PeriodMonthsForFD), 0, PeriodMonthsForFD)
                 .Rows(0).Item("AmountForFD") = IIf(IsNothing(AmountForFD), 0, AmountForFD)
