@@ -7,7 +7,8 @@ Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
 ' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
 ' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered
 ' and passed by the checker; a sweep from one SB account into another entered, passed and found valid for
-' the working date (their execution waits on placeholder enum values: see the report).
+' the working date (their execution waits on placeholder enum values: see the report); an SB account's
+' flexi link to an FD account activated.
 Public Class StandingInstructionJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -70,6 +71,34 @@ Public Class StandingInstructionJobTests
         Assert.Equal(5000D, CDec(valid.Rows(0)("MaxAmtForTrf")))
         ' A second sweep between the same two accounts is refused.
         Assert.True(New bFundsSweeping().SweepInstrExists(source, dest))
+    End Sub
+
+    <Fact>
+    Public Sub AFlexiLinkOfAnSBAccountToAnFDIsActivated()
+        Client.Run(AddressOf FlexiScenario)
+    End Sub
+
+    ' An SB account linked to an FD account (balance over 5000 goes into deposits of 12 months), entered
+    ' and activated by the checker; a link asked for on the FD account itself is refused by the code's check.
+    Private Shared Sub FlexiScenario()
+        DailyDepositJobTests.OpenBranch()
+        Dim cust As Integer = DailyDepositJobTests.NewCustomer("RAJ MEHTA")
+        Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "RAJ MEHTA", 10)
+        Dim fd As Double = DailyDepositJobTests.OpenAccount(cust, "RAJ MEHTA", 20)
+        Dim bad As New bFlexiActivate With {.Acno = fd}
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0668") & "|", bad.ErrorStr)
+        Dim flexi As New bFlexiActivate With {.BranchCode = Br, .Acno = sb, .FlexiAcNo = fd, .BalanceOver = 5000D, .PeriodMonthsForFD = 12,
+            .AmountForFD = 1000D, .FDRatePattern = 16, .FlexiOperator = 1}
+        Assert.True(flexi.IsValid(), flexi.ErrorStr)
+        Assert.True(flexi.InsertUpdate(False, WorkingDate))
+        Assert.True(New bFlexiActivate().PassReject(Checker(), sb, WorkingDate, EnumClass.TransactionPassRejectEnum.Pass, 1, 3))
+        Assert.True(flexi.IsAcNoAlreadyActive(sb))
+        Dim link As New bFlexiActivate
+        Assert.True(link.GetRecord(sb))
+        Assert.Equal(fd, link.FlexiAcNo)
+        Assert.Equal(1S, link.IsFlexiAuthorised)
+        Assert.Equal(WorkingDate, CDate(link.TdLinkDate))
     End Sub
 
     ' A monthly instruction of 100 from the SB account to the RD's deposit 1, due on the working date.
