@@ -27,6 +27,36 @@ CREATE TABLE DailyAgent (
   PRIMARY KEY (BranchCode, Code)
 )
 GO
+-- The daily deposit scheme's control: commission and premature-closure penalty heads, one row a scheme.
+CREATE TABLE DailyDepositControl (
+  AcType smallint NOT NULL,
+  CurrencyCode varchar(10),
+  PLCommissionAc numeric(18,0),
+  PenaltyOnPremCl real,
+  PremPtyRecPLAc numeric(18,0),
+  PremPtyStChg money,
+  PremWithWithPenal smallint,
+  DefaultCustType smallint,
+  Operator int,
+  Supervisor int,
+  Status tinyint,
+  IsAuthorised tinyint,
+  SecurityDepositMargin real,
+  TDSMargin real,
+  TDSPayableGLAccount numeric(18,0),
+  ReverseAgentCommOnPremature smallint,
+  CashWithdrawLimitChecking smallint,
+  PrdInMonth smallint,
+  RevFromAgent smallint,
+  RateForLien money,
+  Slab1 money,
+  Rate1 money,
+  rate2 money,
+  ExcessForDailyFreq smallint,
+  ExcessForWeeklyFreq smallint,
+  PRIMARY KEY (AcType)
+)
+GO
 -- One row a collection of an account on a day (Auto numbered by the data layer's GetNextAutoNo):
 -- Status 0 entered, 1 passed, 2 credited by the entry generation, 9 rejected.
 CREATE TABLE DailyDepositTransaction (

@@ -5,13 +5,15 @@ Imports Solroza.Banking.CBS.Enums
 ' J17 daily deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026, daily deposit type 30), at a branch of four digits
 ' entered as a copy of branch 1 (the code reads an account's branch from the top of a 13-digit number,
-' gBranchCode, so branch 1's 10-digit accounts would read as another branch's): an agent with its SB collection
-' account, passed; two daily deposit accounts mapped to it; the day's collection entered from the agent's
-' list and passed by the checker; the agent's totals read back. The PPF parameters and a PPF account's master saved and read back.
+' gBranchCode, so branch 1's 10-digit accounts would read as another branch's): the daily deposit
+' scheme's control entered and passed; an agent with its SB collection account, passed; two daily deposit
+' accounts mapped to it; the day's collection entered from the agent's list and passed by the checker;
+' the agent's totals read back. The PPF parameters and the master a PPF account's opening makes.
 Public Class DailyDepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const AgentCode As Integer = 71
+    Private Const CommissionHead As Double = 9999001001702
     Friend Const Br As Integer = 1016
 
     <Fact>
@@ -23,6 +25,23 @@ Public Class DailyDepositJobTests
         OpenBranch()
         Dim cust As Integer = NewCustomer("GOPAL RAO")
         Dim sb As Double = OpenAccount(cust, "GOPAL RAO", 10)
+
+        ' The daily deposit scheme (type 30): commission to a PL head, 2% penalty on premature closure; one
+        ' naming a commission head that does not exist is refused by the code's check.
+        OpenHead(CommissionHead, "J17 DD COMMISSION", Br)
+        Dim scheme As New bDailyDepositControl With {.AcType = 30, .PLCommissionAc = CommissionHead + 99, .PenaltyOnPremCl = 2, .OperatorID = 1}
+        Assert.False(scheme.IsValid())
+        Assert.Equal(scheme.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0416") & "|", scheme.ErrorStr)
+        If Not New bDailyDepositControl().GetRecordByAccountType(30, EnumClass.GetRecordConditionEnum.All_Records) Then
+            scheme.PLCommissionAc = CommissionHead
+            Assert.True(scheme.IsValid(), scheme.ErrorStr)
+            Assert.True(scheme.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(New bDailyDepositControl().PassReject(EnumClass.TransactionPassRejectEnum.Pass, CShort(Checker())))
+        End If
+        scheme = New bDailyDepositControl
+        Assert.True(scheme.GetRecordByAccountType(30, EnumClass.GetRecordConditionEnum.All_Records))
+        Assert.Equal(CommissionHead, scheme.PLCommissionAc)
+        Assert.Equal(Checker(), scheme.Supervisor)
 
         ' An agent without a name is refused by the code's check; then entered and passed by the checker.
         Dim agent As New bDailyAgent With {.BranchCode = Br, .Code = 9071, .AccountCode = sb, .CollectionAccount = sb}
