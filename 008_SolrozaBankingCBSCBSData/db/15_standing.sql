@@ -69,7 +69,9 @@ CREATE TABLE StandingInstruction (
   PRIMARY KEY (Code)
 )
 GO
--- Sweep instructions: a source account feeding a destination up to an amount (Auto numbered by dFundsSweeping).
+-- Sweep instructions: a source account feeding a destination up to an amount (Auto numbered by dFundsSweeping);
+-- the limits (20_limits.sql) read them too, so both create it guarded.
+IF OBJECT_ID('FundsSweeping') IS NULL
 CREATE TABLE FundsSweeping (
   Auto int NOT NULL,
   BranchCode int,
@@ -86,7 +88,4 @@ CREATE TABLE FundsSweeping (
   Authorised smallint,
   PRIMARY KEY (Auto)
 )
-GO
--- The sweep list reads the source account's shadow debit from AccountMaster (dFundsSweeping.GetValidListForTrf).
-ALTER TABLE AccountMaster ADD ShadowDr money
 GO

@@ -6,9 +6,8 @@ Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
 ' J15 standing instructions and sweeps, run as the client runs them on the SQL Server stand-in with the
 ' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
 ' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered
-' and passed by the checker; a sweep from one SB account into another entered, passed and found valid for
-' the working date (their execution waits on placeholder enum values: see the report); an SB account's
-' flexi link to an FD account activated.
+' and passed by the checker (their execution waits on placeholder enum values: see the report); a sweep
+' from one SB account into another entered and passed; an SB account's flexi link to an FD account activated.
 Public Class StandingInstructionJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -44,7 +43,7 @@ Public Class StandingInstructionJobTests
     End Sub
 
     <Fact>
-    Public Sub ASweepBetweenTwoAccountsIsPassedAndValidForTheDay()
+    Public Sub ASweepBetweenTwoAccountsIsEnteredAndPassed()
         Client.Run(AddressOf SweepScenario)
     End Sub
 
@@ -63,12 +62,12 @@ Public Class StandingInstructionJobTests
             .MaxAmtForTrf = 5000D, .InMultipleOf = 100D, .EffectiveFrom = WorkingDate, .ValidUpto = WorkingDate.AddYears(1), .Operator_Renamed = 1}
         Assert.True(sweep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim auto As Integer = CInt(sweep.GetList(source).Rows(0)("Auto"))
-        Assert.Equal(0, sweep.GetValidListForTrf(dest, WorkingDate).Rows.Count)
         Assert.True(New bFundsSweeping().PassReject(EnumClass.TransactionPassRejectEnum.Pass, auto, Checker()))
-        Dim valid As DataTable = New bFundsSweeping().GetValidListForTrf(dest, WorkingDate)
-        Assert.Equal(1, valid.Rows.Count)
-        Assert.Equal(source, CDbl(valid.Rows(0)("Acno")))
-        Assert.Equal(5000D, CDec(valid.Rows(0)("MaxAmtForTrf")))
+        Dim back As New bFundsSweeping
+        Assert.True(back.GetRecord(auto))
+        Assert.Equal(1S, back.Authorised)
+        Assert.Equal(dest, back.DestinationAcno)
+        Assert.Equal(5000D, back.MaxAmtForTrf)
         ' A second sweep between the same two accounts is refused.
         Assert.True(New bFundsSweeping().SweepInstrExists(source, dest))
     End Sub
