@@ -5,11 +5,11 @@ Partial Public Class dIntCalc
     Inherits DataCommon
 
     ''' <summary>
-    ''' Every query in this class loads its result under the table name InterestMaster, whatever
+    ''' Every query in this class loads its result under the table name RateMaster, whatever
     ''' table it reads. The Range methods also use this constant as the table they select from.
     ''' </summary>
     Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dIntCalc"
-    Protected Const TableName As String = "InterestMaster"
+    Protected Const TableName As String = "RateMaster"
 
     Public Function MasterReadAc(ByVal pStartNo As Double, ByVal pEndNo As Double) As DataTable
         Try
@@ -96,17 +96,17 @@ Partial Public Class dIntCalc
             ' Only a NULL credit rate is skipped here. A row with a credit rate of 0 still counts
             ' as the rate in force, unlike the debit, penal and against-clearing reads, which skip
             ' rates of 0 or less.
-            SqlStr = " Select Max(EffectiveDate) as effectivedate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and CreditRate is not null "
+            SqlStr = " Select Max(EffectiveDate) as effectivedate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and CreditRate is not null "
             DT = OpenDataTable(SqlStr, TableName, True)
             ' When no row qualifies, MAX gives DBNull. The "1 = 2" query then returns an empty
             ' table, so callers see zero rows instead of an error.
             If DT.Rows.Count > 0 Then
                 If IsDBNull(DT.Rows(0).Item(0)) Then
-                    SqlStr = " Select 0 as CreditRate  from InterestMaster where 1= 2"
+                    SqlStr = " Select 0 as CreditRate  from RateMaster where 1= 2"
                 Else
                     sDate = DT.Rows(0).Item(0)
                     ' If several rows share the chosen date, all their rates are returned.
-                    SqlStr = " Select CreditRate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'"
+                    SqlStr = " Select CreditRate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'"
                 End If
             End If
             Return OpenDataTable(SqlStr, TableName, True)
@@ -137,16 +137,16 @@ Partial Public Class dIntCalc
             Dim SqlStr As String
             ' A zero or NULL against-clearing rate is skipped, so an older positive rate stays in
             ' force.
-            SqlStr = " Select Max(EffectiveDate) as effectivedate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and AgainstClearingRate  > 0  and AgainstClearingRate is not null "
+            SqlStr = " Select Max(EffectiveDate) as effectivedate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and AgainstClearingRate  > 0  and AgainstClearingRate is not null "
             DT = OpenDataTable(SqlStr, TableName, True)
             If DT.Rows.Count > 0 Then
                 If IsDBNull(DT.Rows(0).Item(0)) Then
-                    SqlStr = " Select 0 as AgainstClearingRate from InterestMaster where 1= 2"
+                    SqlStr = " Select 0 as AgainstClearingRate from RateMaster where 1= 2"
                 Else
                     sDate = DT.Rows(0).Item(0)
                     ' The filter is repeated here so that a row sharing the chosen date but
                     ' holding no positive rate is not returned.
-                    SqlStr = " Select AgainstClearingRate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and AgainstClearingRate  > 0  and AgainstClearingRate is not null "
+                    SqlStr = " Select AgainstClearingRate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and AgainstClearingRate  > 0  and AgainstClearingRate is not null "
                 End If
                 Return OpenDataTable(SqlStr, TableName, True)
             Else
@@ -173,16 +173,16 @@ Partial Public Class dIntCalc
             Dim sDate As Object
             Dim SqlStr As String
             ' A zero or NULL DebitRate1 is skipped, so an older positive rate stays in force.
-            SqlStr = " Select Max(EffectiveDate) as effectivedate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and DebitRate1  > 0  and DebitRate1 is not null "
+            SqlStr = " Select Max(EffectiveDate) as effectivedate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and DebitRate1  > 0  and DebitRate1 is not null "
             DT = OpenDataTable(SqlStr, TableName, True)
             If DT.Rows.Count > 0 Then
                 If IsDBNull(DT.Rows(0).Item(0)) Then
-                    SqlStr = " Select 0 as CreditRate  from InterestMaster where 1= 2"
+                    SqlStr = " Select 0 as CreditRate  from RateMaster where 1= 2"
                 Else
                     sDate = DT.Rows(0).Item(0)
                     ' The filter is repeated so that only rows with a positive DebitRate1 at the
                     ' chosen date come back.
-                    SqlStr = " Select DebitRate1  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and DebitRate1  > 0  and DebitRate1 is not null "
+                    SqlStr = " Select DebitRate1  from RateMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and DebitRate1  > 0  and DebitRate1 is not null "
                 End If
                 Return OpenDataTable(SqlStr, TableName, True)
             Else
@@ -210,14 +210,14 @@ Partial Public Class dIntCalc
             Dim sDate As Object
             Dim SqlStr As String
             ' A zero or NULL penal rate is skipped, so an older positive rate stays in force.
-            SqlStr = " Select Max(EffectiveDate) as effectivedate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and PenalRate  > 0  and PenalRate is not null "
+            SqlStr = " Select Max(EffectiveDate) as effectivedate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate <= '" & CDate(pDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and PenalRate  > 0  and PenalRate is not null "
             DT = OpenDataTable(SqlStr, TableName, True)
             If DT.Rows.Count > 0 Then
                 If IsDBNull(DT.Rows(0).Item(0)) Then
-                    SqlStr = " Select 0 as PenalRate from InterestMaster where 1= 2"
+                    SqlStr = " Select 0 as PenalRate from RateMaster where 1= 2"
                 Else
                     sDate = DT.Rows(0).Item(0)
-                    SqlStr = " Select PenalRate  from InterestMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and PenalRate  > 0  and PenalRate is not null "
+                    SqlStr = " Select PenalRate  from RateMaster where AcNo = " & pAcno & " and EffectiveDate = '" & CDate(sDate).ToString(SQLDATEFORMAT(False), usCulture) & "'  and PenalRate  > 0  and PenalRate is not null "
                 End If
                 Return OpenDataTable(SqlStr, TableName, True)
             Else
