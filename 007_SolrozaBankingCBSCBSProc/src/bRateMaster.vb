@@ -274,28 +274,28 @@ Partial Public Class bRateMaster
 				' A zero value is written as DBNull, and FillProperties reads DBNull back as
 				' zero, so in storage zero and missing are the same. This path never writes a
 				' literal 0 for a rate or an amount.
-				rsTmp("BranchCode").Value = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
-				rsTmp("Acno").Value = IIf(Acno = 0, System.DBNull.Value, Acno)
-				rsTmp("AdditionDate").Value = AdditionDate
-				rsTmp("EffectiveDate").Value = EffectiveDate
-				rsTmp("ExpiredDate").Value = ExpiredDate
-				rsTmp("CreditRate").Value = IIf(CreditRate = 0, System.DBNull.Value, CreditRate)
-				rsTmp("PenalRate").Value = IIf(PenalRate = 0, System.DBNull.Value, PenalRate)
-				rsTmp("AgainstClearingRate").Value = IIf(AgainstClearingRate = 0, System.DBNull.Value, AgainstClearingRate)
-				rsTmp("MultipleRate").Value = IIf(MultipleRate = 0, System.DBNull.Value, MultipleRate)
-				rsTmp("DebitAmount1").Value = IIf(DebitAmount1 = 0, System.DBNull.Value, DebitAmount1)
-				rsTmp("DebitRate1").Value = IIf(DebitRate1 = 0, System.DBNull.Value, DebitRate1)
-				rsTmp("DebitAmount2").Value = IIf(DebitAmount2 = 0, System.DBNull.Value, DebitAmount2)
-				rsTmp("DebitRate2").Value = IIf(DebitRate2 = 0, System.DBNull.Value, DebitRate2)
-				rsTmp("DebitAmount3").Value = IIf(DebitAmount3 = 0, System.DBNull.Value, DebitAmount3)
-				rsTmp("DebitRate3").Value = IIf(DebitRate3 = 0, System.DBNull.Value, DebitRate3)
-				rsTmp("DebitAmount4").Value = IIf(DebitAmount4 = 0, System.DBNull.Value, DebitAmount4)
-				rsTmp("DebitRate4").Value = IIf(DebitRate4 = 0, System.DBNull.Value, DebitRate4)
-				rsTmp("DebitAmount5").Value = IIf(DebitAmount5 = 0, System.DBNull.Value, DebitAmount5)
-				rsTmp("DebitRate5").Value = IIf(DebitRate5 = 0, System.DBNull.Value, DebitRate5)
-				rsTmp("Supervisor").Value = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
-				rsTmp("Operator").Value = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
-				rsTmp("Authorised").Value = IIf(Authorised = 0, System.DBNull.Value, Authorised)
+				rsTmp("BranchCode") = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
+				rsTmp("Acno") = IIf(Acno = 0, System.DBNull.Value, Acno)
+				rsTmp("AdditionDate") = AdditionDate
+				rsTmp("EffectiveDate") = EffectiveDate
+				rsTmp("ExpiredDate") = ExpiredDate
+				rsTmp("CreditRate") = IIf(CreditRate = 0, System.DBNull.Value, CreditRate)
+				rsTmp("PenalRate") = IIf(PenalRate = 0, System.DBNull.Value, PenalRate)
+				rsTmp("AgainstClearingRate") = IIf(AgainstClearingRate = 0, System.DBNull.Value, AgainstClearingRate)
+				rsTmp("MultipleRate") = IIf(MultipleRate = 0, System.DBNull.Value, MultipleRate)
+				rsTmp("DebitAmount1") = IIf(DebitAmount1 = 0, System.DBNull.Value, DebitAmount1)
+				rsTmp("DebitRate1") = IIf(DebitRate1 = 0, System.DBNull.Value, DebitRate1)
+				rsTmp("DebitAmount2") = IIf(DebitAmount2 = 0, System.DBNull.Value, DebitAmount2)
+				rsTmp("DebitRate2") = IIf(DebitRate2 = 0, System.DBNull.Value, DebitRate2)
+				rsTmp("DebitAmount3") = IIf(DebitAmount3 = 0, System.DBNull.Value, DebitAmount3)
+				rsTmp("DebitRate3") = IIf(DebitRate3 = 0, System.DBNull.Value, DebitRate3)
+				rsTmp("DebitAmount4") = IIf(DebitAmount4 = 0, System.DBNull.Value, DebitAmount4)
+				rsTmp("DebitRate4") = IIf(DebitRate4 = 0, System.DBNull.Value, DebitRate4)
+				rsTmp("DebitAmount5") = IIf(DebitAmount5 = 0, System.DBNull.Value, DebitAmount5)
+				rsTmp("DebitRate5") = IIf(DebitRate5 = 0, System.DBNull.Value, DebitRate5)
+				rsTmp("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
+				rsTmp("Operator") = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
+				rsTmp("Authorised") = IIf(Authorised = 0, System.DBNull.Value, Authorised)
 			End With
 		Catch excp As Exception
 			Throw LANVOVEXError(excp, "FillRs", g_modName)
