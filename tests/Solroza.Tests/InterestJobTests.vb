@@ -1,0 +1,51 @@
+Imports Solroza.Banking.CBS.CBSData
+Imports Solroza.Banking.CBS.CBSProc
+Imports Solroza.Banking.CBS.Enums
+
+' J18 interest, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019:
+' two SB accounts credited with 10000 and 25000 from a GL head on 14-Dec-2026, each with its credit
+' rate of 4% from 1-Oct-2026 (bRateMaster); the interest run's options checked (bIntCalc) and the
+' credit interest of the quarter to 31-Dec worked out day by day on their balances (bSBCAintCal).
+Public Class InterestJobTests
+
+    Private Const FundHead As Double = 1019999001801
+    Private Shared ReadOnly QuarterEnd As Date = #12/31/2026#
+
+    <Fact>
+    Public Sub SavingsInterestOfTheQuarterIsWorkedOutOnTheBalances()
+        Client.Run(AddressOf InterestScenario)
+    End Sub
+
+    Private Shared Sub InterestScenario()
+        CreatePostingProcedures()
+        LoanJobTests.CopyBranch(LoanJobTests.Br)
+        SetPassingLimit(9, 1000000D, LoanJobTests.Br)
+        LoanJobTests.FirstEntryByTransfer(10)
+        OpenHead(FundHead, "J18 FUNDING", LoanJobTests.Br)
+
+        ' The interest run needs credit, debit or against-clearing interest ticked.
+        Dim run As New bIntCalc With {.OptPrint = 0, .frmoptAddReplace = 1, .txtStartDate = #10/1/2026#, .txtEndDate = QuarterEnd}
+        Assert.False(run.IsValid(0))
+        Assert.Equal(run.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0932"), run.ErrorStr)
+
+        For Each a In {New With {.Balance = 10000D, .Interest = 19.73D}, New With {.Balance = 25000D, .Interest = 49.32D}}
+            Dim sb As Double = LoanJobTests.OpenAccount("ANIL DESAI", 10, 0)
+            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(FundHead, sb, a.Balance), LoanJobTests.Br), autho.ErrorStr)
+            Dim rate As New bRateMaster With {.BranchCode = LoanJobTests.Br, .Acno = sb, .AdditionDate = LoanJobTests.WorkingDate,
+                .EffectiveDate = #10/1/2026#, .ExpiredDate = DBNull.Value, .CreditRate = 4D, .Operator_Renamed = 1, .Authorised = 1}
+            Assert.True(rate.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+            run = New bIntCalc With {.OptPrint = 0, .frmoptAddReplace = 1, .ChkCredit = 1, .txtStartDate = LoanJobTests.WorkingDate,
+                .txtEndDate = QuarterEnd, .txtStartNo = sb, .txtEndNo = sb}
+            Assert.True(run.IsValid(0), run.ErrorStr)
+            ' 18 days (14th to 31st) at the day's balance and 4%: balance x 4 x 18 / 36500.
+            Dim calc As New bSBCAintCal With {.UserStartDate = LoanJobTests.WorkingDate, .UserEndDate = QuarterEnd, .EndDate = QuarterEnd, .ChkCredit = 1}
+            calc.fFindSavingsInt(sb, False)
+            Assert.Equal(a.Interest, calc.NetCrIntCalculated)
+            Assert.Equal(18, calc.TempIntCalcDataTable.Rows.Count)
+            Assert.Equal(a.Balance, CDec(calc.TempIntCalcDataTable.Rows(17)("DrBalance")))
+        Next
+    End Sub
+
+End Class
