@@ -75,7 +75,8 @@ CREATE TABLE LoanDetails (
   BankProfitShare money,
   CustomerProfitShare money,
   ProfitCollectionFreq smallint,
-  ConsortiumRefAcNo numeric(18,0)
+  ConsortiumRefAcNo numeric(18,0),
+  LastPenalCalcDate datetime
 )
 GO
 

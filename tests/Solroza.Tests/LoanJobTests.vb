@@ -109,6 +109,17 @@ Public Class LoanJobTests
         Assert.Equal(CDec(first("PrincipleBreakUp")), CDec(split("PrincipleRecv")))
         Assert.Equal(emi, CDec(split("InterestRecv")) + CDec(split("PrincipleRecv")))
 
+        ' Loan interest at 12% on the debit balance from the disbursement for 30 days (bLoanIntCal):
+        ' 91666 x 12 x 30 / 36500.
+        Dim rate As New bRateMaster With {.BranchCode = Br, .Acno = loan, .AdditionDate = WorkingDate, .EffectiveDate = #10/1/2026#,
+            .ExpiredDate = DBNull.Value, .DebitRate1 = 12D, .Operator_Renamed = 1, .Authorised = 1}
+        Assert.True(rate.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim lic As New bLoanIntCal With {.UserStartDate = WorkingDate, .UserEndDate = WorkingDate.AddDays(29), .EndDate = WorkingDate.AddDays(29),
+            .ChkDebit = 1, .CalcForUserDate = True}
+        lic.fFindLoanInt(loan, False)
+        Assert.Equal(904.1D, lic.NetDrIntCalculated)
+        Assert.Equal(0D, lic.NetPnlIntCalculated)
+
         ' Pre-closure of what is left: more than the balance is refused, the balance is entered.
         Dim left As Decimal = 100000D - emi
         Dim over As New bLoanPrecloser With {.AcNo = loan, .BranchCode = Br, .TrnDate = WorkingDate, .Amount = left + 1D}
