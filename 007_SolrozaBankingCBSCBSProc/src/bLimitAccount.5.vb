@@ -371,7 +371,7 @@ Exit_Part:
             dbChangeHistory = New dChangeHistory
             dt = dbCustomerCreditLine.GetRecord(CustCreditLineNo, pCustNo)
             If dt.Rows.Count > 0 Then
-                If pOption = Enums.EnumClass.AuthoIDEnum.LimitAuthorisation Then
+                If pOption = Enums.EnumClass.AuthoIDEnum.Limit_Acc Then
                     If intPassRej = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
                         If IsDBNull(dt.Rows(0)("UsedAmount")) Then
                             dt.Rows(0)("UsedAmount") = Amount
