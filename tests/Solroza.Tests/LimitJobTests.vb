@@ -3,9 +3,9 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J20 limits, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019: a
-' borrower's security (gold, 60000) in the security master, a limit of 50000 with drawing power 50000
-' on his advance account (type 50), passed; a debit of 30000 within it passes, a second one of 30000
-' beyond it is refused when passed.
+' borrower's security (gold, 60000) in the security master, her credit line of 500000 under the bank's
+' line, a limit of 50000 with drawing power 50000 under it on her advance account (type 50), passed; a
+' debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
 Public Class LimitJobTests
 
     <Fact>
@@ -33,14 +33,30 @@ Public Class LimitJobTests
         Assert.True(secBack.GetRecordBySecurityID(sec.SecurityId))
         Assert.Equal(60000D, secBack.SecurityAmount)
 
-        ' The limit of 50000 against it gives the account its drawing power.
+        ' Her credit line of 500000 under the bank's line; one of no amount is refused.
+        Dim bankLine As Integer = BankCreditLine()
+        Dim nilLine As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = bankLine, .BranchCode = LoanJobTests.Br,
+            .Startdate = LoanJobTests.WorkingDate, .EndDate = LoanJobTests.WorkingDate.AddYears(1)}
+        Assert.False(nilLine.IsValid())
+        Assert.Equal(nilLine.GetBusinessMessage(BusinessCommon.BusinessResource.CustomerResource, "CustMsg0056") & "|", nilLine.ErrorString)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = bankLine, .BranchCode = LoanJobTests.Br, .Amount = 500000D,
+            .Startdate = LoanJobTests.WorkingDate, .EndDate = LoanJobTests.WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.IsValid(), line.ErrorString)
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+
+        ' The limit of 50000 against it, under her credit line, gives the account its drawing power.
         Dim lmt As bLimitAccount = LoanJobTests.Limit(adv, 50000D)
+        lmt.CustCreditLineNo = 1
         Assert.True(lmt.IsValid(), lmt.ErrorStr)
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, adv, 1S, 2))
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(adv))
         Assert.Equal(50000D, ac.AccountMaster.DrawingPower)
+        Dim lineBack As New bCustomerCreditLine
+        Assert.True(lineBack.GetRecord(1, custNo))
+        Assert.Equal(50000D, lineBack.UsedAmount)
 
         ' 30000 within the limit passes; 30000 more would overdraw it and is refused.
         Dim within As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
@@ -54,5 +70,22 @@ Public Class LimitJobTests
         Assert.Equal(-30000D, ac.AccountMaster.ClearBalance)
         Assert.True(New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, scroll, LoanJobTests.Br))
     End Sub
+
+    ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
+    ' sanction raised to cover it).
+    Private Shared Function BankCreditLine() As Integer
+        Dim l As New bBankCreditLine
+        If l.GetRecord(1) Then Return 1
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        If bank.TotalLimitForSanction < 10000000D Then
+            bank.TotalLimitForSanction = 10000000D
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        l = New bBankCreditLine With {.TITLE = "J20 BANK LINE", .Amount = 10000000D, .CurrencyCode = "INR", .SanctionDate = #4/1/2026#,
+            .Startdate = #4/1/2026#, .EndDate = #3/31/2028#, .Operator1 = 1}
+        Assert.True(l.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), l.ErrorStr)
+        Return l.Auto
+    End Function
 
 End Class
