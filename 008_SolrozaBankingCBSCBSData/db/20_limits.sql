@@ -128,25 +128,35 @@ GO
 ALTER TABLE AccountMaster ADD ShadowDr money
 GO
 
--- The bank's credit lines (bBankCreditLine) and a customer's share of one (bCustomerCreditLine), as
--- their classes fill them; the tables stand in 26_dayend.sql with their keys.
-ALTER TABLE BankCreditLine ADD Title varchar(100), Amount money, NonFundAmount money, UsedAmount money, UsedNonFundAmt money,
+-- The bank's credit lines (bBankCreditLine; Auto is the next number) and a customer's share of one
+-- (bCustomerCreditLine; numbered from 1 per customer by dCustomerCreditLine.GetNextCrLineNo, so keyed by
+-- customer and number), as their classes fill them. 26_dayend.sql creates thinner ones when these are absent.
+IF OBJECT_ID('BankCreditLine') IS NULL
+CREATE TABLE BankCreditLine (
+  Auto int NOT NULL PRIMARY KEY,
+  CurrencyCode varchar(10),
+  Title varchar(100), Amount money, NonFundAmount money, UsedAmount money, UsedNonFundAmt money,
   ShadowUsedAmt money, Margin decimal(9,4), SanctionDate datetime, StartDate datetime, EndDate datetime, CreateDate datetime,
   LastModifiedDate datetime, Purpose1From smallint, Purpose1To smallint, Purpose2From smallint, Purpose2To smallint,
   Purpose3From smallint, Purpose3To smallint, Scheme1From smallint, Scheme1To smallint, Scheme2From smallint, Scheme2To smallint,
   Scheme3From smallint, Scheme3To smallint, Industry1From smallint, Industry1To smallint, Industry2From smallint, Industry2To smallint,
   Industry3From smallint, Industry3To smallint, Remarks varchar(255), Operator int, Supervisor int, CorrectionOpr int,
   CorrectionSpr int, Authorised smallint, Status smallint
+)
 GO
-ALTER TABLE CustomerCreditLine ADD ShadowUsedAmt money, CreateDate datetime, LastModifiedDate datetime, Direct smallint,
-  FundedCapital money, NonFundedCapital money, Minimum money, Percentage decimal(9,4), Purpose1From smallint, Purpose1To smallint,
-  Purpose2From smallint, Purpose2To smallint, Purpose3From smallint, Purpose3To smallint, Scheme1From smallint, Scheme1To smallint,
-  Scheme2From smallint, Scheme2To smallint, Scheme3From smallint, Scheme3To smallint, Industry1From smallint, Industry1To smallint,
-  Industry2From smallint, Industry2To smallint, Industry3From smallint, Industry3To smallint, Remarks varchar(255), Supervisor int
-GO
--- A customer's credit lines are numbered from 1 per customer (dCustomerCreditLine.GetNextCrLineNo), so
--- the key is the customer and the number (26_dayend.sql keyed the number alone; its key as PostgreSQL named it).
-ALTER TABLE CustomerCreditLine DROP CONSTRAINT customercreditline_pkey
-GO
-ALTER TABLE CustomerCreditLine ADD PRIMARY KEY (CustNo, CrLineNo)
+IF OBJECT_ID('CustomerCreditLine') IS NULL
+CREATE TABLE CustomerCreditLine (
+  CrLineNo int NOT NULL,
+  CustNo int NOT NULL,
+  BankCrLineNo int,
+  BranchCode int,
+  Amount money, NonFundAmount money, UsedAmount money, UsedNonFundAmt money, ShadowUsedAmt money,
+  StartDate datetime, EndDate datetime, CreateDate datetime, LastModifiedDate datetime,
+  GuaranteeMode tinyint, Direct smallint, FundedCapital money, NonFundedCapital money, Minimum money, Percentage decimal(9,4),
+  Purpose1From smallint, Purpose1To smallint, Purpose2From smallint, Purpose2To smallint, Purpose3From smallint, Purpose3To smallint,
+  Scheme1From smallint, Scheme1To smallint, Scheme2From smallint, Scheme2To smallint, Scheme3From smallint, Scheme3To smallint,
+  Industry1From smallint, Industry1To smallint, Industry2From smallint, Industry2To smallint, Industry3From smallint, Industry3To smallint,
+  Remarks varchar(255), Operator int, Supervisor int, Status tinyint, Authorised tinyint,
+  PRIMARY KEY (CustNo, CrLineNo)
+)
 GO

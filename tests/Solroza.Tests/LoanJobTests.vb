@@ -197,11 +197,11 @@ Public Class LoanJobTests
     End Sub
 
     ' The branch entered once as a copy of branch 1 (same working date and grade).
-    Friend Shared Sub CopyBranch(ByVal code As Integer)
+    Friend Shared Sub CopyBranch(ByVal code As Integer, Optional ByVal name As String = "J19 BRANCH", Optional ByVal alpha As String = "J19")
         Dim b As New bBranchMaster
         If b.GetRecord(code) Then Return
         Assert.True(b.GetRecord(1))
-        b.Code = code : b.Name = "J19 BRANCH" : b.AlphaCode = "J19"
+        b.Code = code : b.Name = name : b.AlphaCode = alpha
         b.HODesignatedStatus = CType(1, EnumClass.BranchStatusEnum) ' on line: the data layer reads 0 as off-line
         Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
