@@ -9,3 +9,18 @@ CREATE TABLE InspectionTransaction (
   Operator int, EntryDate datetime, Supervisor int, AuthoriseDate datetime, StatusInd smallint, Authorised smallint
 )
 GO
+
+-- Customer requests (J35: bRequestQueue / dRequestQueue), Code numbered by the data layer (max + 1);
+-- a request is pending while DelDate is null.
+CREATE TABLE RequestQueue (
+  Code int NOT NULL PRIMARY KEY, BranchCode int, CustID int, Acno numeric(18,0), ChannelID smallint, RequestID smallint,
+  RequestDesc varchar(200), ReqRecDate datetime, DelThru varchar(60), DelOperator int, DelSupervisor int,
+  CustAdderss varchar(200), DelDate datetime, Status smallint, RefNo varchar(30), CardNumber numeric(20,0),
+  LoanType smallint, LoanAmount money, LoanMonths int, DDOwnBranch smallint, DDDrAcNo numeric(18,0), DDBank int,
+  DDBranch int, DDFavouring varchar(100), DDAmount money, DDForState int, DDForCity int, DDCollectionState int,
+  DDCollectionCity int, DDCollectionBranch int, CompanyCode int, ProductCode int, ProductType int, UnitAmount money,
+  UnitCurrency varchar(5), PeriodMonths int, NoOfUnits int, TotalAmount money, ApplicantName varchar(100),
+  ApplicantAddr1 varchar(100), ApplicantAddr2 varchar(100), ApplicantAddr3 varchar(100), ApplicantCityName varchar(60),
+  ApplicantPinCode numeric(10,0), ApplicantBirthDate datetime
+)
+GO

@@ -262,4 +262,94 @@ Public Class ReturnsJobTests
         Assert.True(New bInspectionTransaction().GetInspectionStatus(#12/14/2026#, cust))
     End Sub
 
+    <Fact>
+    Public Sub AStaffSalaryFileIsPostedFromAGLHeadToTwoStaffAccounts()
+        Client.Run(AddressOf SalaryScenario)
+    End Sub
+
+    ' A salary file of two staff SB accounts entered by admin, listed for the checker, posted as one
+    ' transfer batch (Dr the salaries head, Cr each account) and marked passed by the file's name.
+    Private Shared Sub SalaryScenario()
+        CreatePostingProcedures()
+        OpenHead(SalaryHead, "J36 STAFF SALARIES")
+        SetPassingLimit(9, 100000D)
+        Dim supervisor As Integer = Checker()
+        Dim file As String = "SAL" & Now.Ticks
+        Dim staff As New Dictionary(Of Double, Decimal)
+        For Each item In {Tuple.Create("MEERA NAIR", 25000D), Tuple.Create("JOHN DSOUZA", 31000D)}
+            Dim ac As bAccounts = AccountJobTests.OpenSb(AccountJobTests.NewCustomer(item.Item1), item.Item1, 0)
+            Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
+            Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
+            Dim sal As New bStaffSalary With {.IsNewAcc = True, .AcNo = CStr(ac.AcNo), .Name = item.Item1, .Salary = item.Item2,
+                .TrnDate = WorkingDate, .FileName = file, .FileType = 1, .Oprator = 1, .BranchCode = 1, .DebitAcno = SalaryHead}
+            Assert.True(sal.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            staff.Add(ac.AcNo, item.Item2)
+        Next
+        Dim waiting As DataTable = New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1, file)
+        Assert.Equal(staff.Keys.ToList(), waiting.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AccountNo"))).ToList())
+
+        Dim dr As bDailyTransactions = Voucher(SalaryHead, EnumClass.TransactionNatureEnum.TransferDebit, staff.Values.Sum())
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        For Each row As DataRow In waiting.Rows
+            Dim cr As bDailyTransactions = Voucher(CDbl(row("AccountNo")), EnumClass.TransactionNatureEnum.Credit, CDec(row("Salary")))
+            cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+            Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Next
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(New bStaffSalary().UpdateUnAuthoByFileName(1, supervisor, 1, file))
+
+        Assert.Equal(0, New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1, file).Rows.Count)
+        For Each item In staff
+            Dim back As New bStaffSalary
+            Assert.True(back.GetRecord(CLng(item.Key), WorkingDate, 1))
+            Assert.Equal(1S, back.Authorised)
+            Assert.Equal(supervisor, back.Supervisor)
+            Dim credited As New bAccounts
+            Assert.True(credited.GetRecord(item.Key))
+            Assert.Equal(item.Value, credited.AccountMaster.ClearBalance)
+        Next
+
+        ' A salary line of no amount is refused by the code's own check.
+        Dim nil As New bStaffSalary
+        Assert.False(nil.IsValidSalary(Voucher(staff.Keys.First(), EnumClass.TransactionNatureEnum.Credit, 0D), False, 9))
+        Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
+    End Sub
+
+    Private Const SalaryHead As Double = 9999001003601
+
+    <Fact>
+    Public Sub TwoCustomerRequestsWaitAndTheDeliveredOneIsNoLongerPending()
+        Client.Run(AddressOf RequestScenario)
+    End Sub
+
+    ' A cheque-book and a statement request of one account wait in the queue; the first is delivered.
+    Private Shared Sub RequestScenario()
+        Dim cust As Integer = AccountJobTests.NewCustomer("NITA SEN")
+        Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "NITA SEN", 0)
+        Dim codes As New List(Of Integer)
+        For Each request As Short In {1S, 2S}
+            Dim q As New bRequestQueue With {.BranchCode = 1, .CustID = cust, .Acno = ac.AcNo, .ChannelID = 1, .RequestID = request,
+                .RequestDesc = "CHEQUE BOOK OF 25 LEAVES      025", .ReqRecDate = WorkingDate}
+            Assert.True(q.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            codes.Add(q.Code)
+        Next
+        Dim listed = New bRequestQueue().GetRecordForCheque().Rows.Cast(Of DataRow).Where(Function(r) CDbl(r("AcNo")) = ac.AcNo)
+        Assert.Equal(codes, listed.Select(Function(r) CInt(r("Code"))).ToList())
+        Assert.Equal("NITA SEN", listed.First()("AccountName"))
+        Assert.True(New bRequestQueue().IsReqeustPending(CLng(ac.AcNo), 1))
+
+        Dim delivered As New bRequestQueue
+        Assert.True(delivered.GetRecord(CShort(codes(0))))
+        delivered.DelDate = WorkingDate : delivered.DelThru = "COUNTER" : delivered.DelOperator = 1 : delivered.Status = 1
+        Assert.True(delivered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.False(New bRequestQueue().IsReqeustPending(CLng(ac.AcNo), 1))
+        Assert.True(New bRequestQueue().IsReqeustPending(CLng(ac.AcNo), 2))
+        Dim back As New bRequestQueue
+        Assert.True(back.GetRecord(CShort(codes(0))))
+        Assert.Equal("COUNTER", back.DelThru)
+        Assert.Equal(WorkingDate, CDate(back.DelDate))
+        Assert.Equal({codes(1)}, New bRequestQueue().GetRecordForCheque().Select("AcNo = " & ac.AcNo).Select(Function(r) CInt(r("Code"))).ToArray())
+    End Sub
+
 End Class
