@@ -258,7 +258,7 @@ Partial Public Class dALM
             If intInsert = 1 Then
                 ' The unfiltered select only provides the column layout for the new row.
                 strQuery = dbHelper.GetSelectQuery("almmastermaping")
-                dt = OpenDataTable(strQuery, TableName, True)
+                dt = OpenDataTable(strQuery, "almmastermaping", True)
                 Row = dt.NewRow()
                 With dt
                     Row("ALMRepNo") = Val(ALMRepNo)
@@ -296,7 +296,7 @@ Partial Public Class dALM
                 ' The existing row is found by its auto column (passed as OldALMNo) within the
                 ' report, which lets ALMNo itself be changed.
                 strQuery = dbHelper.GetSelectQuery("almmastermaping") & " where auto = " & OldALMNo & " and almrepno = " & ALMRepNo
-                dt = OpenDataTable(strQuery, TableName, True)
+                dt = OpenDataTable(strQuery, "almmastermaping", True)
                 If dt.Rows.Count <= 0 Then
                     strError = "Record Not Found For Updating"
                 Else

@@ -42,7 +42,7 @@ Partial Public Class dALM
 				Exit Function
 			End If
 			varSqlStmt = dbHelper.GetSelectQuery("almreport") & " WHERE ALMREPNO =" & ALMRepNo & " order by almno "
-			rsALMRep = OpenDataTable(varSqlStmt, rsALMRep, TableName, True)
+			rsALMRep = OpenDataTable(varSqlStmt, rsALMRep, "almreport", True)
 			For Each rsALMNosMaster In rsALMMaster.Rows
 				
 				AccountString = CStr(rsALMNosMaster.Item("AcNo"))

@@ -212,7 +212,7 @@ Partial Public Class dALM
 
                 ' The rows read here give the table whose columns the new report row takes.
                 varSQL = dbHelper.GetSelectQuery("almreport") & " WHERE ALMREPNO =" & ALMRepNo
-                Rs_ALM = OpenDataTable(varSQL, TableName, True)
+                Rs_ALM = OpenDataTable(varSQL, "almreport", True)
                 R = Rs_ALM.NewRow
                 ' The row takes its ALMNo and Description from the first mapping row, the same row
                 ' that gave the percentages.
