@@ -221,3 +221,33 @@ CREATE TABLE TrnSpl (
   PRIMARY KEY (TrnNo, TrnDate, BranchCode)
 )
 GO
+
+-- ALM (J34: bALM / dALM): a report master numbered max + 1, its mapping lines (EntryFlag 3 = from the
+-- accounts' balances, 2 = formula; BaseType 6/5/4/7 = deposits/loans/CC-OD/bills, else an AcNo range
+-- "from:to;"), with the bucket percentages; AlmReport = the buckets the code works out (in lakhs).
+CREATE TABLE AlmRepMaster (ALMRepNo int NOT NULL PRIMARY KEY, RepName varchar(60), Title varchar(100))
+GO
+CREATE TABLE AlmMasterMaping (
+  Auto int IDENTITY(1,1) NOT NULL PRIMARY KEY, ALMRepNo int, ALMNo int, Description varchar(100), EntryFlag smallint,
+  FormulaField varchar(200), BaseType smallint, AcNo varchar(500), DepositAmount smallint, InterestDue smallint,
+  InterestPaid smallint, PartWithdrawal smallint, TDS smallint, MaturityAmount smallint,
+  B1_15 float, B16_30 float, B31_60 float, B61_90 float, B91_180 float, B181_365 float, B1_2 float, B2_3 float,
+  B3_4 float, B4_5 float, B5above float, Dummy1 varchar(50), Dummy2 varchar(50), Dummy3 varchar(50), Per float
+)
+GO
+CREATE TABLE AlmReport (
+  ALMRepNo int NOT NULL, ALMNo int NOT NULL, Description varchar(100), B0_15 money, B16_30 money, B31_60 money,
+  B61_90 money, B91_180 money, B181_365 money, B1_2 money, B2_3 money, B3_4 money, B4_5 money, B5above money,
+  PRIMARY KEY (ALMRepNo, ALMNo)
+)
+GO
+CREATE TABLE AlmNote (ALMRepNo int NOT NULL, No int NOT NULL, Description varchar(200), PRIMARY KEY (ALMRepNo, No))
+GO
+-- Day balances of each deposit, written with the accounts' balances at day end (dBalances.BalTransferFromAccounts).
+IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
+  Acno numeric(18,0) NOT NULL, DepositNumber int NOT NULL, TrnDate datetime NOT NULL, BranchCode int, DepositAmount money,
+  InterestAmount money, InterestPaid money, ClosingBalance money, NetInterest money, NetTax money, PartWithdrawal money,
+  PartWithdrawalDue money, PartWithdrawalPaid money, PartWithdrawalTax money, CummulativeTax money,
+  PRIMARY KEY (Acno, DepositNumber, TrnDate)
+)
+GO

@@ -352,4 +352,53 @@ Public Class ReturnsJobTests
         Assert.Equal({codes(1)}, New bRequestQueue().GetRecordForCheque().Select("AcNo = " & ac.AcNo).Select(Function(r) CInt(r("Code"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub AnALMReportSpreadsAGLHeadsConsolidatedBalanceOverItsBuckets()
+        Client.Run(AddressOf AlmScenario)
+    End Sub
+
+    ' A GL head funded by a passed transfer, the day's balances taken over at bank level (branch 9999,
+    ' as the day end does), and an ALM report mapping the head 40/60 into the first two buckets; the
+    ' code gives each bucket's share of the balance in lakhs.
+    Private Shared Sub AlmScenario()
+        CreatePostingProcedures()
+        OpenHead(AlmHead, "J34 CALL MONEY LENT")
+        OpenHead(AlmFunding, "J34 ALM FUNDING")
+        SetPassingLimit(9, 100000D)
+        Dim dr As bDailyTransactions = Voucher(AlmHead, EnumClass.TransactionNatureEnum.TransferDebit, 90000D)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(AlmFunding, EnumClass.TransactionNatureEnum.Credit, 90000D)
+        cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(New Solroza.Banking.CBS.CBSData.dBalances().BalTransferFromAccounts(WorkingDate))
+        Dim head As New bGLPL
+        Assert.True(head.GetRecord(AlmHead))
+        Dim lakhs As Decimal = Math.Abs(head.ClearBalance + head.PendingClg) / 100000D
+
+        ' A report without a name is refused with the code's message.
+        Dim nameless As New bALM With {.ALMRepTitle = "LIQUIDITY"}
+        Assert.False(nameless.GetDataUpdateALMRepMast(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(" Report Name Must Not Be Empty ... ", nameless.strErr)
+        Dim alm As New bALM With {.ALMRepName = "J34 ALM", .ALMRepTitle = "STRUCTURAL LIQUIDITY"}
+        Assert.True(alm.GetDataUpdateALMRepMast(EnumClass.DataUpdateEnum.Insert))
+        Dim repNo As Integer = alm.GetALMRepMasterList().Rows.Cast(Of DataRow).Max(Function(r) CInt(r("ALMRepNo")))
+        Assert.True(New bALM().GetALMMapingInsertUpdate(1, repNo, 1, 0, "CALL MONEY", 3, "", 1, AlmHead & ":" & AlmHead & ";", dbl1_15:=40, dbl16_30:=60))
+        Assert.True(New bALM().GetALMMapingInsertUpdate(1, repNo, 2, 0, "TERM DEPOSITS", 3, "", 6, ""))
+        Assert.Equal(2, New bALM().GetALMMapingList(CShort(repNo)).Rows.Count)
+
+        Dim has As Boolean
+        Dim doc = New bALM().GetALMReport(has, WorkingDate, repNo, 0, "", "", "", "", "", "", "BANK", "HO", "CITY", WorkingDate, "admin", 3)
+        Assert.True(has)
+        Dim rows As DataRowCollection = DirectCast(doc.DataSource, DataTable).Rows
+        Assert.Equal("CALL MONEY", rows(0)("Description"))
+        Assert.Equal(lakhs * 0.4D, CDec(rows(0)("B0_15")))
+        Assert.Equal(lakhs * 0.6D, CDec(rows(0)("B16_30")))
+        Assert.Equal(0D, CDec(rows(0)("B31_60")))
+    End Sub
+
+    Private Const AlmHead As Double = 9999001003401
+    Private Const AlmFunding As Double = 9999001003402
+
 End Class
