@@ -67,9 +67,10 @@ Public Class Table
         End Get
     End Property
 
-    ''' <summary>Keeps the data (DataTable, DataSet, DataView or any IEnumerable) as given.</summary>
+    ''' <summary>Keeps the data (DataSet, DataView or any IEnumerable) as given; a DataTable's rows are
+    ''' taken in here, as the engine takes them (callers clear their table after).</summary>
     Public Sub SetDataSource(ByVal val As Object)
-        mDataSource = val
+        mDataSource = If(TypeOf val Is System.Data.DataTable, DirectCast(val, System.Data.DataTable).Copy(), val)
     End Sub
 
     ''' <summary>The data given to SetDataSource; Nothing before.</summary>
