@@ -5343,8 +5343,8 @@ Public Class EnumClass
         BISP
         CardCharges
         CreditVoucher
-        DemandDraft
-        BCCTT
+        DemandDraft = 2
+        BCCTT = 1050
         OTHERSVOUCHER
         BIDDEPOSIT
         Pointer
