@@ -9,7 +9,7 @@ Public Class ClearingJobTests
     Private Shared Insufficient As Short
 
     ' Other banks of city 1 and one branch of each, entered once and re-used.
-    Private Shared Sub ClearingMasters()
+    Friend Shared Sub ClearingMasters()
         Dim city As New bCities
         Assert.True(city.GetRecord(1S))
         If city.ClgType1Lotsize = 0 Then
@@ -171,7 +171,7 @@ Public Class ClearingJobTests
     End Sub
 
     ' A clearing debit of an inward cheque on the account, as the branch posts it.
-    Private Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
+    Friend Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
         Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1,
             .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = 2,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule, .VoucherType = EnumClass.VoucherTypesEnum.InwardClearing,
@@ -182,7 +182,7 @@ Public Class ClearingJobTests
     End Function
 
     ' Funds the account through outward clearing: a cheque lodged, passed, lotted, posted and realised.
-    Private Shared Sub Deposit(ByVal acno As Double, ByVal amount As Decimal, ByVal checker As Integer)
+    Friend Shared Sub Deposit(ByVal acno As Double, ByVal amount As Decimal, ByVal checker As Integer)
         Dim chq As bClearingTransactions = Cheque(acno, 102, amount, 601)
         Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
         Dim rec As Integer = chq.TrnAuto
@@ -212,7 +212,7 @@ Public Class ClearingJobTests
 
     ' The posting procedures (created by the client with the bank in day-end mode), the clearing GL
     ' head of city 1, branch 1's presentation date and a checker; gives the checker's user code.
-    Private Shared Function Setup() As Integer
+    Friend Shared Function Setup() As Integer
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
         bank.SystemLock = 1
@@ -264,7 +264,7 @@ Public Class ClearingJobTests
     End Function
 
     ' An authorised customer with a passed SB account (type 10).
-    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
+    Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
         Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
             .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}

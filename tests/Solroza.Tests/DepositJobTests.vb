@@ -134,7 +134,7 @@ Public Class DepositJobTests
     End Function
 
     ' An account of the type (10 SB, 20 FD) for the customer, entered by admin and passed by the checker.
-    Private Shared Function OpenAccount(ByVal custNo As Integer, ByVal name As String, ByVal acType As Short) As Double
+    Friend Shared Function OpenAccount(ByVal custNo As Integer, ByVal name As String, ByVal acType As Short) As Double
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, acType)
