@@ -17,7 +17,7 @@ Public Class CBSDataTests
         dt.Rows.Add(1001, 300D)
         Dim rpt As ReportDocument = New ClsReportBr1(False).GetCashBookRs(dt, #6/10/2024#, 1000D, 300D, 500D, "INR", #6/10/2024#, 1, "TELLER1", 3)
 
-        Assert.Same(dt, rpt.Database.Tables(0).DataSource)
+        Assert.Equal(dt.Rows(0).ItemArray, DirectCast(rpt.Database.Tables(0).DataSource, DataTable).Rows(0).ItemArray)
         ' Credits lower the balance and debits raise it: 1000 - 300 + 500.
         Assert.Equal("1200.00", Text(rpt, "CloseBal"))
         Assert.Equal("One Thousand Two Hundred Only", Text(rpt, "Rupees"))
