@@ -22,7 +22,7 @@ Public Class RemittanceJobTests
         Client.Run(AddressOf DraftScenario)
     End Sub
 
-    Friend Shared Sub DraftScenario()
+    Private Shared Sub DraftScenario()
         CreatePostingProcedures()
         CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "J13 BRANCH", "J13")
