@@ -303,11 +303,11 @@ Public Class biNPAProvisionMaster
     Dim ret As Boolean
             ' An insert, or a save with no table loaded, reloads the table with key 0 to get its
             ' columns. The new DataTable made on the next line is replaced by that call.
-            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate) Then
+            If (rsMain Is Nothing) Or (UpdateMode = EnumClass.DataUpdateEnum.Insert) Then
                 rsMain = New DataTable
     GetRecord(0)
             End If
-    If UpdateMode = EnumClass.DataUpdateEnum.InsertUpdate Then
+    If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
         Dim dr As DataRow
                 ' NewRow takes its columns from rsMain, so this must come after the table has been
                 ' loaded.
