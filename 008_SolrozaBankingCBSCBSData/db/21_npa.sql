@@ -1,5 +1,6 @@
 -- NPA classification and write-off (J21): the asset classes with their overdue ranges and provision
--- rates. Plain SQL Server DDL; columns and types as diNPAParameter and biNPAParameter name them.
+-- rates, the reasons, the classification and provision records, loan interest and write-offs.
+-- Plain SQL Server DDL; columns and types as the iNPA*/dInterestMaster/dTrnWrittenOff classes name them.
 -- Batches are split on lines holding just GO.
 
 -- NPA asset classes (biNPAParameter; Auto numbered by diNPAParameter, Status 1 for the classes in use).
@@ -37,6 +38,137 @@ CREATE TABLE iNPAParameter (
   NPASubCode smallint,
   StartRangeReceivable int,
   EndRangeReceivable int,
+  ReceivableIntReversReq smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- The NPA reasons bNpaCal tests, by their fixed codes (3 = instalment overdue); LoanApply/AdvApply 1
+-- apply a reason to loans/advances. The code numbers them itself, so they are starting data.
+CREATE TABLE iNPAReason (
+  Code smallint NOT NULL,
+  Description varchar(100),
+  Calculation varchar(200),
+  LoanApply smallint,
+  AdvApply smallint,
+  PRIMARY KEY (Code)
+)
+GO
+INSERT INTO iNPAReason (Code, Description, LoanApply, AdvApply) VALUES (3, 'INSTALMENT OVERDUE', 1, 1)
+GO
+
+-- Reasons switched on per account type (biNPAINTIndicator; -1 = on, Reason11 1 = on).
+CREATE TABLE iNPAIntIndicator (
+  AcType smallint NOT NULL,
+  Reason1 smallint, Reason2 smallint, Reason3 smallint, Reason4 smallint, Reason5 smallint, Reason6 smallint,
+  Reason7 smallint, Reason8 smallint, Reason9 smallint, Reason10 smallint, Reason11 smallint,
+  PRIMARY KEY (AcType)
+)
+GO
+
+-- An account's NPA classification (biNPAAcMaster; Status 1 current, 9 superseded).
+CREATE TABLE iNPAAcMaster (
+  Auto int NOT NULL,
+  Branchcode int,
+  Acno numeric(18,0),
+  DateofCal datetime,
+  EffDate datetime,
+  NormalDate datetime,
+  NpaCode smallint,
+  NPASubCode smallint,
+  NpaReasion1 smallint, NpaReasion2 smallint, NpaReasion3 smallint, NpaReasion4 smallint, NpaReasion5 smallint,
+  NpaReasion6 smallint, NpaReasion7 smallint, NpaReasion8 smallint, NpaReasion9 smallint, NpaReasion10 smallint,
+  NpaReasion11 smallint,
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsReversed smallint,
+  IsFromMovement smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Provisions booked on an NPA account (biNPAProvisionMaster; NpaNature 1 interest, 2 principal, 3 unsecured).
+CREATE TABLE iNPAProvisionMaster (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  DateofCalculation datetime,
+  NpaCode smallint,
+  NPASubCode smallint,
+  BaseAmount money,
+  ProvisionRate money,
+  Provision money,
+  NpaNature smallint,
+  NetAmount money,
+  GlPlAcRef numeric(18,0),
+  ReversAmount money,
+  LastDateofRevers datetime,
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsReversed smallint,
+  ToGenerateVoucher smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Interest applied to a loan and what of it was received (dInterestMaster).
+IF OBJECT_ID('InterestMaster') IS NULL
+CREATE TABLE InterestMaster (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  IntApplyDate datetime,
+  Amount money,
+  AmountRec money,
+  TaxRecAmount money,
+  NetAmount money,
+  LastDtRec datetime,
+  InterestType smallint,
+  Status smallint,
+  NpaStatus smallint,
+  NpaDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+
+ALTER TABLE AccountMaster ADD LastReceivableRecDate datetime
+GO
+
+-- Write-offs of a loan's dues, entered and passed (bTrnWrittenOff; Auto from dTrnWrittenOff.GetNextAutoID).
+CREATE TABLE TrnWrittenOff (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  Acno numeric(18,0),
+  Amount money,
+  Charges money,
+  Interest money,
+  Principle money,
+  MemoDetails varchar(200),
+  Particulars varchar(200),
+  ScrollID int,
+  TDBatchNumber int,
+  VoucherType smallint,
+  VoucherTakenFrom smallint,
+  Operator int,
+  Supervisor int,
+  RefDailyAutoNo int,
+  NewInstAmt money,
+  Status smallint,
+  CurrencyCode varchar(10),
+  CurrencyAmount money,
+  CurrencyRate money,
+  Authorised smallint,
+  NewNoOfInstalment int,
+  Int7Charges money,
+  Insurance money,
+  EntryType smallint,
+  WriteOffAuto numeric(18,0),
+  Writeoffby smallint,
+  fromdate datetime,
+  todate datetime,
+  SilentCharges money,
+  int7Penal money,
   PRIMARY KEY (Auto)
 )
 GO

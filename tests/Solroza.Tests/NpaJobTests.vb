@@ -5,7 +5,88 @@ Imports Solroza.Banking.CBS.Enums
 ' J21 NPA parameters, run as the client runs them on the SQL Server stand-in: the asset classes of
 ' term loans (type 50) with their overdue-instalment ranges and provision rates, entered and passed;
 ' a loan three instalments (about 100 days) overdue falls in SUB STANDARD with 15% provision.
+' Classification (bNpaCal): two loans of branch 1019 (LoanJobTests' helpers) disbursed to SB by transfer,
+' one with its first instalment 100 days before the working date (4 periods of 30 days overdue:
+' SUB STANDARD, 15% of the debit balance provided, the account marked NPA), one 20 days overdue that
+' stays standard; an SB account is refused as not a loan.
 Public Class NpaJobTests
+
+    <Fact>
+    Public Sub AnOverdueLoanIsClassifiedAndProvided()
+        Client.Run(AddressOf ClassificationScenario)
+    End Sub
+
+    Private Shared Sub ClassificationScenario()
+        ParameterScenario()
+        ' The overdue-instalment reason (3) switched on for term loans.
+        Dim ind As New biNPAINTIndicator
+        If Not ind.GetRecord(LoanJobTests.LoanType) Then
+            ind = New biNPAINTIndicator With {.AcType = LoanJobTests.LoanType, .Reason3 = -1}
+            Assert.True(ind.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        CreatePostingProcedures()
+        LoanJobTests.CopyBranch(LoanJobTests.Br)
+        LoanJobTests.FirstEntryByTransfer(10) : LoanJobTests.FirstEntryByTransfer(LoanJobTests.LoanType)
+        SetPassingLimit(9, 1000000D, LoanJobTests.Br)
+        LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
+        Dim sb As Double = LoanJobTests.OpenAccount("MEENA DAS", 10, 0)
+        Dim late As Double = OverdueLoan(sb, 100)
+        Dim recent As Double = OverdueLoan(sb, 20)
+
+        Dim err As String = ""
+        Dim npa As New bNpaCal
+        Assert.True(npa.NPAIdentificationForNonNPAWithAcType(late, 0, WorkingDate, LoanJobTests.Br, 1, 3, False, False, err), err)
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(late))
+        Assert.Equal(2S, ac.AccountMaster.NPACode)
+        Dim cls As New biNPAAcMaster
+        Assert.True(cls.GetCurrentNPAAcDetails(late))
+        Assert.Equal(2S, cls.NPACode)
+        Assert.Equal(1S, cls.NpaReasion3)
+        Dim intProv, prinProv, baseAmt As Decimal
+        Assert.True(New diNPAProvisionMaster().GetReverseInt_PrinProvAmt(late, 2, #12:00:00 AM#, intProv, prinProv, err, baseAmt))
+        Assert.Equal(15000D, prinProv)
+        Assert.Equal(-100000D, baseAmt)
+
+        Assert.False(npa.NPAIdentificationForNonNPAWithAcType(recent, 0, WorkingDate, LoanJobTests.Br, 1, 3, False, False, err))
+        Assert.True(ac.GetRecord(recent))
+        Assert.True(ac.AccountMaster.NPACode <= 1S)
+
+        err = ""
+        Assert.False(npa.NPAIdentificationForNonNPAWithAcType(sb, 0, WorkingDate, LoanJobTests.Br, 1, 3, False, False, err))
+        Assert.Equal(npa.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1075") & "|", err)
+
+        ' A write-off of the NPA loan's 100000 entered and listed for passing; passing it is refused while
+        ' term loans have no written-off GL account, and the entry is rejected.
+        Dim wo As New bTrnWrittenOff With {.TrnDate = WorkingDate, .BranchCode = LoanJobTests.Br, .AcNo = late, .Amount = 100000D,
+            .Principle = 100000D, .Particulars = "NPA WRITE OFF", .OperatorID = 1, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 100000D}
+        Assert.True(wo.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim list As DataTable = wo.GetListForAutho(LoanJobTests.Br)
+        Assert.Single(list.Select("acno = " & late))
+        Dim pass As New bTrnWrittenOff
+        Assert.False(pass.Pass(wo.AutoNo, WorkingDate, LoanJobTests.Br, 2, 3))
+        Assert.Equal("WrittenOf GL Account Not Set For This Account Type.", pass.ErrorStr)
+        Assert.True(New bTrnWrittenOff().Reject(wo.AutoNo, WorkingDate, LoanJobTests.Br, 2))
+        Assert.Empty(wo.GetListForAutho(LoanJobTests.Br).Select("acno = " & late))
+    End Sub
+
+    ' A term loan of 100000 in 12 monthly instalments whose first fell due the given days before the
+    ' working date, passed with its limit and paid out to the SB account by transfer.
+    Private Shared Function OverdueLoan(ByVal sb As Double, ByVal daysOverdue As Integer) As Double
+        Dim loan As Double = LoanJobTests.OpenAccount("MEENA DAS", LoanJobTests.LoanType, 100000D)
+        Dim first As Date = WorkingDate.AddDays(-daysOverdue)
+        Dim ld As New bLoanDetails With {.Acno = loan, .BranchCode = LoanJobTests.Br, .Principle = 100000D, .NumberOfInst = 12,
+            .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 8334D, .LoanType = 0,
+            .FirstInstDate = first, .NextInstDate = first, .LoanMaturityDate = first.AddMonths(11)}
+        Assert.True(ld.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        LoanJobTests.PassAccount(loan)
+        Dim lmt As bLimitAccount = LoanJobTests.Limit(loan, 100000D)
+        Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, loan, 1S, 2))
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(loan, sb, 100000D), LoanJobTests.Br), autho.ErrorStr)
+        Return loan
+    End Function
 
     <Fact>
     Public Sub AssetClassesAreSetForTermLoans()
@@ -20,7 +101,7 @@ Public Class NpaJobTests
             If p.GetRecordByCode(c.Code) Then Continue For
             p = New biNPAParameter With {.Code = c.Code, .Classification = c.Name, .StartRangeInstallment = c.From, .EndRangeInstallment = c.To,
                 .StartRangeInterest = c.From, .EndRangeInterest = c.To, .StartAcType = 50, .EndAcType = 50, .AmtProRate = c.Rate,
-                .IntProRate = 100, .StdAssets = If(c.Code = 1, 1S, 0S), .MarkAcAsNPA = If(c.Code = 1, 0S, 1S), .Operator_Renamed = 1, .CreatDate = WorkingDate}
+                .IntProRate = 100, .PrinProvReqd = 1, .StdAssets = If(c.Code = 1, 1S, 0S), .MarkAcAsNPA = If(c.Code = 1, 0S, 1S), .Operator_Renamed = 1, .CreatDate = WorkingDate}
             Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             ' Passed by a supervisor: the class is in use (status 1).
             Dim pass As New biNPAParameter
