@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' Classification (bNpaCal): two loans of branch 1019 (LoanJobTests' helpers) disbursed to SB by transfer,
 ' one with its first instalment 100 days before the working date (4 periods of 30 days overdue:
 ' SUB STANDARD, 15% of the debit balance provided, the account marked NPA), one 20 days overdue that
-' stays standard; an SB account is refused as not a loan.
+' stays standard; an SB account is refused as not a loan. A write-off of the NPA loan (bTrnWrittenOff)
+' entered and listed for passing, refused while the type has no written-off GL, then rejected.
 Public Class NpaJobTests
 
     <Fact>
