@@ -545,6 +545,7 @@ Public Class bLockerOperationCharges
                 objTrn = New bDailyTransactions()
                 With objTrn
                     .AcNo = mPlAcno
+                    .CurrencyCode = gAcCurrency(DebitAcno)
                     .BranchCode = mvarBranchCode
                     .TrnDate = mTrnDate
                     .Amount = mAmount
