@@ -12,8 +12,8 @@ Public Class ChargesJobTests
     Private Const IncomeHead As Double = 9999001002301
     Private Const TaxHead As Double = 9999001002302
     Private Const FundHead As Double = 9999001002303
-    Private Const Pattern As String = "23"
-    Private Const SubPattern As String = "1"
+    Friend Const Pattern As String = "23"
+    Friend Const SubPattern As String = "1"
 
     <Fact>
     Public Sub AChequeBookChargeIsPostedWithItsServiceTaxThenWaived()
@@ -77,7 +77,7 @@ Public Class ChargesJobTests
 
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
     ' the tax pattern above the charge; the charge set for SB accounts of the branch's grade. Once.
-    Private Shared Sub ChequeBookCharge()
+    Friend Shared Sub ChequeBookCharge()
         Dim chg As New bChargesMaster
         If Not chg.GetRecord(EnumCharges.ChargesEnum.chgChequebookIssueCharges) Then
             chg = New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgChequebookIssueCharges,

@@ -81,6 +81,59 @@ Public Class LockerJobTests
         Assert.Equal(2, CInt(kept.ContentQty))
     End Sub
 
+    ' A year's rent of 1200 on a locker account of branch 1023 (13-digit numbers, so the charge lookup
+    ' reads the branch and type from the number), taken from the holder's SB account: the charges test's
+    ' pattern 23/1 is set for locker operation charges (9041) on locker accounts of the branch's grade
+    ' with a rent income head; the entry posts the income credit and the SB debit when passed.
+    <Fact>
+    Public Sub LockerRentIsCollectedFromTheHoldersAccount()
+        Client.Run(AddressOf RentScenario)
+    End Sub
+
+    Private Shared Sub RentScenario()
+        Const Br As Integer = 1023, RentHead As Double = 9999001002701, FundHead As Double = 9999001002702
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(RentHead, "J27 LOCKER RENT", Br)
+        OpenHead(FundHead, "J27 FUNDING", Br)
+        ChargesJobTests.ChequeBookCharge()
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim setFor As New bBrGradeAcTypeCharges
+        If Not setFor.GetRecord(CShort(Val(branch.BranchGrade)), 60, EnumCharges.ChargesEnum.chgLockerOperationCharges) Then
+            Dim applied As New DataTable
+            For Each c As String In {"ChargesNo", "PatternNo", "Frequency", "PLAcNo", "CurrencyCode"}
+                applied.Columns.Add(c)
+            Next
+            applied.Rows.Add(CInt(EnumCharges.ChargesEnum.chgLockerOperationCharges), ChargesJobTests.Pattern, 0, RentHead, "INR")
+            setFor.BranchGrade = CStr(Val(branch.BranchGrade)) : setFor.AcType = 60
+            setFor.LetAppliedChargesNo(applied)
+            Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+
+        Dim income As Decimal = Balance(RentHead, True)
+        For Each name As String In {"LEENA KAPUR", "SURESH NAIR"}
+            Dim lockerAc As Double = OpenLockerAccount(name, 2, Br)
+            Dim sb As Double = OpenAccountAt(Br, name)
+            TransferAt(Br, FundHead, sb, 5000D, "J27 OPENING")
+            Dim rent As New bLockerOperationCharges With {.LockerAcno = lockerAc, .LockerType = LockerType, .LockerNumber = 1,
+                .DebitAcno = sb, .TrnDate = WorkingDate, .BranchCode = Br, .CrDr = EnumClass.TransactionNatureEnum.Debit, .Amount = 1200D,
+                .PatternNo = ChargesJobTests.Pattern, .SubPatternNo = ChargesJobTests.SubPattern,
+                .Particulars = "LOCKER RENT", .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
+            Dim chargeNo As Integer = 1
+            Do While New bLockerOperationCharges().GetRecord(chargeNo) : chargeNo += 1 : Loop
+            Assert.True(rent.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), rent.ErrorStr)
+            Dim pass As New bLockerOperationCharges
+            Assert.True(pass.PassLockerCharges(chargeNo, EnumClass.TransactionPassRejectEnum.Pass, 2, 3), pass.ErrorStr)
+            PassWaiting(Br, sb)
+            Assert.Equal(3800D, Balance(sb))
+            Dim saved As New bLockerOperationCharges
+            Assert.True(saved.GetRecord(chargeNo))
+            Assert.NotEqual(0, CInt(saved.DailyTrnAuto))
+        Next
+        Assert.Equal(income + 2400D, Balance(RentHead, True))
+    End Sub
+
     ' The bank's locker parameters and branch 1's terms for type J27: the branch row is entered in the
     ' bulk form without rent (a rent change writes history under a web session only), then its rent set.
     Private Shared Sub SetLockerParameters()
@@ -114,26 +167,26 @@ Public Class LockerJobTests
         Return no
     End Function
 
-    ' An authorised customer with a passed locker account (type 60) and its locker-account row.
-    Private Shared Function OpenLockerAccount(ByVal name As String, ByVal checker As Integer) As Double
+    ' An authorised customer with a passed locker account (type 60, at branch 1 unless told) and its locker-account row.
+    Private Shared Function OpenLockerAccount(ByVal name As String, ByVal checker As Integer, Optional ByVal br As Integer = 1) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 60)
-        ac.AcNo = If(last = 0, 1060000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 60 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(60, "INR")
+        Dim last As Long = ac.GetLastAccountNo(br, 60)
+        ac.AcNo = If(last = 0, br * 1000000000L + 60000001L, last + 1)
+        ac.BranchCode = br : ac.AcType = 60 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(60, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = br
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Dim la As New bLockerAccount With {.BranchCode = 1, .Acno = ac.AcNo, .Status = bLockerAccount.eLockerAcStatus.eOperative,
+        Dim la As New bLockerAccount With {.BranchCode = br, .Acno = ac.AcNo, .Status = bLockerAccount.eLockerAcStatus.eOperative,
             .OperationMode = 1, .Password = "J27KEY"}
         Assert.True(la.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Return ac.AcNo
