@@ -81,7 +81,7 @@ Public Class LockerJobTests
         Assert.Equal(2, CInt(kept.ContentQty))
     End Sub
 
-    ' A year's rent of 1200 on a locker account of branch 1023 (13-digit numbers, so the charge lookup
+    ' A year's rent of 1200 on a locker allotted at branch 1023 (13-digit numbers, so the charge lookup
     ' reads the branch and type from the number), taken from the holder's SB account: the charges test's
     ' pattern 23/1 is set for locker operation charges (9041) on locker accounts of the branch's grade
     ' with a rent income head; the entry posts the income credit and the SB debit when passed.
@@ -97,6 +97,7 @@ Public Class LockerJobTests
         OpenHead(RentHead, "J27 LOCKER RENT", Br)
         OpenHead(FundHead, "J27 FUNDING", Br)
         ChargesJobTests.ChequeBookCharge()
+        SetLockerParameters(Br)
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(Br))
         Dim setFor As New bBrGradeAcTypeCharges
@@ -114,10 +115,16 @@ Public Class LockerJobTests
         Dim income As Decimal = Balance(RentHead, True)
         For Each name As String In {"LEENA KAPUR", "SURESH NAIR"}
             Dim lockerAc As Double = OpenLockerAccount(name, 2, Br)
+            Dim lockerNo As Integer = NewLocker(2, Br)
+            Dim la As New bLockerAccount
+            Assert.True(la.AllotLocker(Br, lockerAc, LockerType, CShort(lockerNo), 1200D, 12, 1, WorkingDate, WorkingDate.AddYears(1)), la.ErrorStr)
+            Assert.True(la.PassLockerAllotment(Br, lockerAc, 2), la.ErrorStr)
+            Assert.True(la.GetRecord(lockerAc))
+            Assert.Equal(1200D, la.LockerRent)
             Dim sb As Double = OpenAccountAt(Br, name)
             TransferAt(Br, FundHead, sb, 5000D, "J27 OPENING")
-            Dim rent As New bLockerOperationCharges With {.LockerAcno = lockerAc, .LockerType = LockerType, .LockerNumber = 1,
-                .DebitAcno = sb, .TrnDate = WorkingDate, .BranchCode = Br, .CrDr = EnumClass.TransactionNatureEnum.Debit, .Amount = 1200D,
+            Dim rent As New bLockerOperationCharges With {.LockerAcno = lockerAc, .LockerType = LockerType, .LockerNumber = lockerNo,
+                .DebitAcno = sb, .TrnDate = WorkingDate, .BranchCode = Br, .CrDr = EnumClass.TransactionNatureEnum.Debit, .Amount = la.LockerRent,
                 .PatternNo = ChargesJobTests.Pattern, .SubPatternNo = ChargesJobTests.SubPattern,
                 .Particulars = "LOCKER RENT", .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
             Dim chargeNo As Integer = 1
@@ -134,36 +141,37 @@ Public Class LockerJobTests
         Assert.Equal(income + 2400D, Balance(RentHead, True))
     End Sub
 
-    ' The bank's locker parameters and branch 1's terms for type J27: the branch row is entered in the
-    ' bulk form without rent (a rent change writes history under a web session only), then its rent set.
-    Private Shared Sub SetLockerParameters()
+    ' The bank's locker parameters and a branch's terms (branch 1 unless told) for type J27: the branch
+    ' row is entered in the bulk form without rent (a rent change writes history under a web session
+    ' only), then its rent set.
+    Private Shared Sub SetLockerParameters(Optional ByVal b As Integer = 1)
         Dim par As New bLockerParameter
         If Not par.GetRecord() Then
             par.RentRoundOff = 1 : par.NoOfFreeOpr = 12 : par.AllowedRentReceiveCash = 1
             Assert.True(par.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
         Dim br As New bLockerBranchParameter
-        If Not br.GetRecord(1, LockerType) Then
-            br.LockerBrPara = "0^" & LockerType & "^12^1^0^0^0^MEDIUM^10^0^0|"
+        If Not br.GetRecord(b, LockerType) Then
+            br.LockerBrPara = "0^" & LockerType & "^12^" & b & "^0^0^0^MEDIUM^10^0^0|"
             Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(br.GetRecord(1, LockerType))
+            Assert.True(br.GetRecord(b, LockerType))
             br.LockerRent = 1200D
             Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
     End Sub
 
     ' The next free locker number of the type, entered with its party and bank keys and passed.
-    Private Shared Function NewLocker(ByVal checker As Integer) As Integer
+    Private Shared Function NewLocker(ByVal checker As Integer, Optional ByVal b As Integer = 1) As Integer
         Dim no As Integer = 1
-        Do While New bLocker().GetRecord(1, LockerType, no, bLocker.eLockerStatus.eVacant) OrElse
-                 New bLocker().GetRecord(1, LockerType, no, bLocker.eLockerStatus.eOccupied)
+        Do While New bLocker().GetRecord(b, LockerType, no, bLocker.eLockerStatus.eVacant) OrElse
+                 New bLocker().GetRecord(b, LockerType, no, bLocker.eLockerStatus.eOccupied)
             no += 1
         Loop
-        Dim locker As New bLocker With {.BranchCode = 1, .LockerType = LockerType, .LockerNumber = no, .Description = "LOCKER " & no,
+        Dim locker As New bLocker With {.BranchCode = b, .LockerType = LockerType, .LockerNumber = no, .Description = "LOCKER " & no,
             .PartyKey = 2700 + no, .BankKey = 2700 + no, .Rent = 1200D, .Period = 12, .Operator_Renamed = 1}
         Assert.True(locker.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), locker.ErrorStr)
-        Dim pass As New bLocker With {.BranchCode = 1, .LockerType = LockerType, .LockerNumber = no, .Status = bLocker.eLockerStatus.eVacant, .Supervisor = checker}
-        Assert.True(pass.Pass(1), pass.ErrorStr)
+        Dim pass As New bLocker With {.BranchCode = b, .LockerType = LockerType, .LockerNumber = no, .Status = bLocker.eLockerStatus.eVacant, .Supervisor = checker}
+        Assert.True(pass.Pass(b), pass.ErrorStr)
         Return no
     End Function
 
