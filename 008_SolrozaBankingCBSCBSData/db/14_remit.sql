@@ -421,3 +421,52 @@ CREATE TABLE DraftLost (
   PRIMARY KEY (BranchCode, BatchNo)
 )
 GO
+
+-- Draft and pay-order cancellations, revalidations and duplicates (dRemitTransaction, bRemitTransaction's
+-- FillRs/FillProperties); one row per branch and remittance batch (BranchMaster.LastRemitTransNo).
+-- Guarded: 26_dayend.sql holds a thin copy for the day end's pending checks.
+IF OBJECT_ID('RemitTransaction') IS NULL
+CREATE TABLE RemitTransaction (
+  BranchCode int NOT NULL,
+  BatchNo int NOT NULL,
+  DDBC varchar(2),
+  DraftCode numeric(18,0),
+  NewDraftCode numeric(18,0),
+  DraftCodeDesc varchar(100),
+  InstrumentAlpha varchar(10),
+  InstrumentNumber numeric(18,0),
+  InstrumentDate datetime,
+  InstrumentStatus smallint,
+  NoOfPages smallint,
+  TrnType smallint,
+  Indicator smallint,
+  Crossing smallint,
+  Sign1 varchar(50),
+  Sign2 varchar(50),
+  DrSchNo varchar(10),
+  CrSchNo varchar(10),
+  TokenNo varchar(20),
+  ChargeAmount money,
+  ChargeDebitBy smallint,
+  DebitAcno numeric(18,0),
+  Particulars varchar(200),
+  TrnDate datetime,
+  Amount money,
+  FromTable varchar(50),
+  Operator int,
+  Supervisor int,
+  IsCancelAuthorised tinyint,
+  IsRevalidationAuthorised tinyint,
+  IsDuplicateAuthorised tinyint,
+  IsLostAuthorised tinyint,
+  LostBranchCode smallint,
+  SysCalculatedCharges money,
+  SysPattern varchar(20),
+  SysSubPattern varchar(20),
+  CurrencyCode varchar(10),
+  CurrencyRate float,
+  CurrencyAmount money,
+  CashierAuto int,
+  PRIMARY KEY (BranchCode, BatchNo)
+)
+GO
