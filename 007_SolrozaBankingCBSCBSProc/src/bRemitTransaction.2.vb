@@ -25,7 +25,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             ' one row first. If there is no row, the index throws and the error is rethrown
             ' through LANVOVEXError.
             dr = rsMain.Rows(0)
-            If OperationType = RemitTransOperationType.DD_Origination_Payorder Or OperationType = RemitTransOperationType.DraftParty_Reversal_Authorisation Or OperationType = RemitTransOperationType.DDParty_Reversal_Authorisation Then
+            If OperationType = RemitTransOperationType.DD_Origination_Payorder Or OperationType = RemitTransOperationType.DraftParty_Reversal_Authorisation Or OperationType = RemitTransOperationType.Cancellation Then
 
                 ' Zero numbers and empty strings are stored as DBNull, so the column is null
                 ' rather than 0 or "".
@@ -54,8 +54,8 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                 dr("TrnDate") = TrnDate
                 dr("Amount") = IIf(Amount = 0, DBNull.Value, Amount)
                 dr("FromTable") = IIf(FromTable = "", DBNull.Value, FromTable)
-
-            ElseIf OperationType = RemitTransOperationType.DDParty_Cancel_Entry Then
+            End If
+            If OperationType = RemitTransOperationType.Cancellation Then
 
                 ' Cancellation sets instrumentstatus 2 and marks it authorised in the same step.
                 dr("instrumentstatus") = 2
@@ -75,7 +75,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             ElseIf OperationType = RemitTransOperationType.DraftParty_Reversal_Authorisation Then
                 dr("TrnType") = BCPOStatusEnum.DraftreverseAuthorised
             End If
-            If OperationType = RemitTransOperationType.DDParty_Cancel_Entry Then
+            If OperationType = RemitTransOperationType.Cancellation Then
 
                 dr("isCancelAuthorised") = 1S
             ElseIf OperationType = RemitTransOperationType.DDParty_Revalidation_Authorisation Then
