@@ -36,7 +36,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
                 dr("DraftCode") = IIf(DraftCode = 0, DBNull.Value, DraftCode)
                 dr("InstrumentNumber") = IIf(InstrumentNumber = 0, DBNull.Value, InstrumentNumber)
                 dr("InstrumentDate") = InstrumentDate
-                If DDBCType = RemittanceParam.DraftOrPayorder Then
+                If DDBCType = RemittanceParam.DemandDraft Then
                     ' InstrumentAlpha is the exception: empty stays "" and is never turned into
                     ' null.
                     dr("InstrumentAlpha") = IIf(InstrumentAlpha = "", "", InstrumentAlpha)
@@ -125,7 +125,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
             dr("Operator") = IIf(OperatorID = 0, DBNull.Value, OperatorID)
             dr("DDBC") = IIf(DDBC = "", DBNull.Value, DDBC)
             dr("DraftCode") = IIf(DraftCode = 0, DBNull.Value, DraftCode)
-            If DDBCType = RemittanceParam.DraftOrPayorder Then
+            If DDBCType = RemittanceParam.DemandDraft Then
                 dr("InstrumentAlpha") = IIf(InstrumentAlpha = "", "", InstrumentAlpha)
             End If
             dr("InstrumentNumber") = IIf(InstrumentNumber = 0, DBNull.Value, InstrumentNumber)
@@ -196,7 +196,7 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
 
                 dr("sign1") = IIf(Sign1 = "", DBNull.Value, Sign1)
                 dr("LostBranchCode") = IIf(LostBranchCode = 0, DBNull.Value, LostBranchCode)
-                If DDBCType = RemittanceParam.DraftOrPayorder Then
+                If DDBCType = RemittanceParam.DemandDraft Then
 
                     dr("InstrumentAlpha") = IIf(InstrumentAlpha = "", "", InstrumentAlpha)
                 End If
@@ -300,9 +300,9 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
 
             ' Details are fetched even when no row was found, using whatever the properties hold.
             ' Drafts are looked up by InstrumentAlpha, banker cheques by DraftCode.
-            If DDBCType = RemittanceParam.DraftOrPayorder Then
+            If DDBCType = RemittanceParam.DemandDraft Then
                 FetchDdDetails(BranchCode, InstrumentAlpha, CStr(InstrumentNumber), InstrumentDate, pRemitCancelType)
-            ElseIf DDBCType = RemittanceParam.BankerCheque Then
+            ElseIf DDBCType = RemittanceParam.BC Then
                 FetchBCDetails(BranchCode, DraftCode, CStr(InstrumentNumber), InstrumentDate, pRemitCancelType)
             End If
 
