@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.Enums
 ' J13 remittances, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1 working on 14-Dec-2026): the DD payable head with its remittance parameters,
 ' a range of DD leaves taken into HO stock, sent to branch 1 and received; two drafts issued from an SB
-' account by transfer and passed, the first paid, the second reported lost.
+' account by transfer and passed, the first paid, the second reported lost; two more cancelled.
 Public Class RemittanceJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -94,6 +94,65 @@ Public Class RemittanceJobTests
         Dim marked As New bTrnRemitDetails
         Assert.True(marked.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first + 1, WorkingDate, amount))
         Assert.Equal(CInt(EnumClass.BCPOStatusEnum.IS_LD), CInt(marked.InstrumentStatus))
+    End Sub
+
+    <Fact>
+    Public Sub DraftsAreCancelledAndRefundedToTheSbAccount()
+        Client.Run(AddressOf CancelScenario)
+    End Sub
+
+    ' Two drafts issued from an SB account and passed, then both cancelled (an authorised cancellation
+    ' refunds the amount to the account and marks the draft); a second cancellation of one is refused.
+    Private Shared Sub CancelScenario()
+        CreatePostingProcedures()
+        CopyBranch(9999, "HEAD OFFICE", "HO")
+        CopyBranch(Br, "J13 BRANCH", "J13")
+        SetPassingLimit(9, 100000D, Br)
+        OpenHead(DDHead, "J13 DRAFTS PAYABLE", Br)
+        OpenHead(FundHead, "J13 FUNDING", Br)
+        RemitParameters(EnumClass.RemittanceParam.DDByBranch, DDHead, "J13 DEMAND DRAFTS", "DD")
+        Dim first As Integer = DraftStock()
+        FirstEntryByTransfer()
+        Dim sb As Double = OpenSb("MEERA IYER")
+        Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 20000D, Nothing), Br), fund.ErrorStr)
+        For i As Integer = 0 To 1
+            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(sb, DDHead, 5000D, Draft(first + i, "KIRAN TRADERS")), Br), autho.ErrorStr)
+        Next
+        Dim dd0 As New bGLPL
+        Assert.True(dd0.GetRecord(DDHead))
+
+        Dim batch As Integer
+        For i As Integer = 0 To 1
+            Dim cancel As New bRemitTransaction With {.OperationType = EnumClass.RemitTransOperationType.Cancellation,
+                .DDBCType = EnumClass.RemittanceParam.DemandDraft, .BranchCode = Br, .DraftCode = DDHead, .InstrumentAlpha = Series,
+                .InstrumentNumber = first + i, .InstrumentDate = WorkingDate, .TrnDate = WorkingDate, .Amount = 5000D,
+                .ChargeDebitBy = EnumClass.YesNoEnum.Yes, .DebitAcno = sb, .Particulars = "J13 DD CANCEL", .OperatorID = 1, .Supervisor = 2}
+            Assert.True(cancel.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), cancel.ErrorStr)
+            Assert.True(String.IsNullOrEmpty(cancel.ErrorStr), cancel.ErrorStr)
+            ' The refund (Dr the payable head, Cr the account) waits on the draft's own scroll and is passed there.
+            PassWaiting(Br, sb)
+            batch = cancel.BatchNo
+        Next
+        Dim ac As New bAccounts
+        Assert.True(ac.GetRecord(sb))
+        Assert.Equal(20000D, ac.AccountMaster.ClearBalance)
+        Dim dd1 As New bGLPL
+        Assert.True(dd1.GetRecord(DDHead))
+        Assert.Equal(dd0.ClearBalance - 10000D, dd1.ClearBalance)
+        Dim marked As New bTrnRemitDetails
+        Assert.True(marked.fGetRecordOnDDPONo(Br, Series, first + 1, WorkingDate, EnumClass.RemittanceParam.DemandDraft))
+        Assert.Equal(CInt(EnumClass.BCPOStatusEnum.Issuedinbalance), CInt(marked.InstrumentStatus))
+
+        ' The second draft's cancellation, read back and entered again, is refused.
+        Dim again As New bRemitTransaction With {.DDBCType = EnumClass.RemittanceParam.DemandDraft}
+        Assert.True(again.GetRecordOnBatch(Br, batch, EnumClass.RemittanceParam.DemandDraft))
+        Assert.Equal(1S, again.IsCancelAuthorised)
+        Assert.Equal(Series, again.InstrumentAlpha)
+        again.OperationType = EnumClass.RemitTransOperationType.Cancellation
+        Assert.False(again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1279") & vbCrLf, again.ErrorStr)
     End Sub
 
     <Fact>
