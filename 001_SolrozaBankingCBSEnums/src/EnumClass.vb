@@ -6406,9 +6406,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum OBCStatus
-        OBCStatusTranferred
-        OBCStatusRealised
-        OBCStatusClosed
+        OBCStatusTranferred = 8
+        OBCStatusRealised = 6
+        OBCStatusClosed = 9
     End Enum
 
     Public Enum iBase
