@@ -23,20 +23,7 @@ Public Class BillsJobTests
 
     Private Shared Sub LimitScenario()
         FourDigitBranch(Br, "J22 BRANCH")
-        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
-        OpenHead(BillsHead, "J22 BILLS FOR COLLECTION", Br)
-        Dim control As New bBillsControl
-        If Not control.GetRecForBaseAndCallingCode(3, "J22") Then
-            control = New bBillsControl With {.Description = "J22 OUTWARD BILLS", .callingCode = "J22", .BaseType = 3, .Controltype = 1,
-                .commincomeplac = IncomeHead, .postageincomeplac = IncomeHead, .miscincomeplac = IncomeHead, .negochgplac = IncomeHead,
-                .commpaidplac = IncomeHead, .postagepaidplac = IncomeHead, .miscpaidplac = IncomeHead, .interestrecplac = IncomeHead,
-                .odintrecvplac = IncomeHead, .chqreturnchrgplac = IncomeHead, .rebateexpplac = IncomeHead, .IntReceivable = IncomeHead,
-                .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead}
-            Assert.True(control.IsValid(), control.ErrorStr)
-            Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(control.GetRecForBaseAndCallingCode(3, "J22"))
-        End If
-        Assert.Equal(BillsHead, control.GlNo)
+        Dim control As bBillsControl = OutwardControl()
 
         For Each l In {New With {.Name = "J22 EXPORTER ONE", .Limit = 50000D}, New With {.Name = "J22 EXPORTER TWO", .Limit = 20000D}}
             Dim acno As Double = OpenAccountAt(Br, l.Name)
@@ -60,6 +47,73 @@ Public Class BillsJobTests
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0098") & "|", bad.ErrorStr)
     End Sub
+
+    ' The outward bills control (base type 3, calling code J22) with its heads, entered once.
+    Private Shared Function OutwardControl() As bBillsControl
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        OpenHead(BillsHead, "J22 BILLS FOR COLLECTION", Br)
+        Dim control As New bBillsControl
+        If Not control.GetRecForBaseAndCallingCode(3, "J22") Then
+            control = New bBillsControl With {.Description = "J22 OUTWARD BILLS", .callingCode = "J22", .BaseType = 3, .Controltype = 1,
+                .commincomeplac = IncomeHead, .postageincomeplac = IncomeHead, .miscincomeplac = IncomeHead, .negochgplac = IncomeHead,
+                .commpaidplac = IncomeHead, .postagepaidplac = IncomeHead, .miscpaidplac = IncomeHead, .interestrecplac = IncomeHead,
+                .odintrecvplac = IncomeHead, .chqreturnchrgplac = IncomeHead, .rebateexpplac = IncomeHead, .IntReceivable = IncomeHead,
+                .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead}
+            Assert.True(control.IsValid(), control.ErrorStr)
+            Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(control.GetRecForBaseAndCallingCode(3, "J22"))
+        End If
+        Assert.Equal(BillsHead, control.GlNo)
+        Return control
+    End Function
+
+    <Fact>
+    Public Sub OutwardBillsAreLodgedForCollection()
+        Client.Run(AddressOf ObcScenario)
+    End Sub
+
+    Private Shared Sub ObcScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim control As bBillsControl = OutwardControl()
+        Dim branch As New bBillsControlBranch
+        If Not branch.GetRecord(Br, control.Code) Then
+            branch = New bBillsControlBranch With {.BranchCode = Br, .Code = control.Code, .BaseType = control.BaseType,
+                .callingCode = control.callingCode, .lastrunningNo = 1}
+            Assert.True(branch.IsValid(), branch.ErrorStr)
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+
+        Dim params As New bBankParameters
+        Assert.True(params.GetRecord())
+        For Each b In {New With {.Name = "J22 DRAWER ONE", .Amount = 50000D}, New With {.Name = "J22 DRAWER TWO", .Amount = 12000D}}
+            Dim bill As bobc = NewBill(control.Code, OpenAccountAt(Br, b.Name), b.Amount)
+            Assert.True(bill.IsValid(), bill.ErrorStr)
+            Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
+            Dim verify As New bobc
+            Assert.True(verify.GetRecord(Br, control.Code, bill.Number, Year(CDate(params.YearEndDate))), verify.ErrorStr)
+            Assert.Equal(b.Amount, verify.billamount)
+            Assert.Equal(0S, verify.EntryAuthorised)
+            verify.OperationType = EnumClass.EnOBCOperationType.Verfication
+            verify.Supervisor = 2
+            Assert.True(verify.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), verify.ErrorStr)
+            Dim saved As New bobc
+            Assert.True(saved.GetRecord(Br, control.Code, bill.Number, Year(CDate(params.YearEndDate))))
+            Assert.Equal(1S, saved.EntryAuthorised)
+        Next
+
+        Dim bad As bobc = NewBill(control.Code, OpenAccountAt(Br, "J22 DRAWER THREE"), 1000D)
+        bad.lrnumber = ""
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1110") & vbCrLf, bad.ErrorStr)
+    End Sub
+
+    ' A bill as the lodging screen fills it: the drawee, the goods sent by lorry, due 30 days on.
+    Private Shared Function NewBill(ByVal ctrl As Short, ByVal acno As Double, ByVal amount As Decimal) As bobc
+        Return New bobc With {.OperationType = EnumClass.EnOBCOperationType.Insert, .BranchCode = Br, .BillCtrlType = ctrl,
+            .OBCdate = WorkingDate, .Acno = acno, .billnumber = "INV" & CInt(amount), .BillDate = WorkingDate, .lrnumber = "LR" & CInt(amount),
+            .lrdate = WorkingDate, .billamount = amount, .goodsvalue = amount, .bywhom = "J22 TRANSPORT", .transportname = "J22 TRANSPORT",
+            .actname = "J22 DRAWEE", .duedaysfrom = 1, .DueDate = WorkingDate.AddDays(30), .Operator_Renamed = 1}
+    End Function
 
     <Fact>
     Public Sub ALetterOfCreditIsOpenedWithItsContraEntries()
