@@ -7,7 +7,9 @@ Imports Solroza.Banking.CBS.Enums
 ' 50000 and 20000 for two customers, entered and authorised; a limit without a sanctioned amount is
 ' refused with the code's own message. A letter of credit of 100000 opened on a term deposit account
 ' (J24's type 24: the LC code takes accounts of base types 3, 4 and 6) and passed: its contra entries
-' go to the currency's LC heads.
+' go to the currency's LC heads. Two outward bills lodged under the control's branch numbering and
+' verified (a bill without a lorry receipt is refused); two inward bills booked under an inward (IBC)
+' control (one without the sending party is refused).
 Public Class BillsJobTests
 
     Private Const Br As Integer = 1022
@@ -48,20 +50,20 @@ Public Class BillsJobTests
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0098") & "|", bad.ErrorStr)
     End Sub
 
-    ' The outward bills control (base type 3, calling code J22) with its heads, entered once.
-    Private Shared Function OutwardControl() As bBillsControl
+    ' A bills control (outward: base type 3, calling code J22) with its heads, entered once.
+    Private Shared Function OutwardControl(Optional ByVal base As Short = 3, Optional ByVal calling As String = "J22") As bBillsControl
         OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
         OpenHead(BillsHead, "J22 BILLS FOR COLLECTION", Br)
         Dim control As New bBillsControl
-        If Not control.GetRecForBaseAndCallingCode(3, "J22") Then
-            control = New bBillsControl With {.Description = "J22 OUTWARD BILLS", .callingCode = "J22", .BaseType = 3, .Controltype = 1,
+        If Not control.GetRecForBaseAndCallingCode(base, calling) Then
+            control = New bBillsControl With {.Description = calling & " BILLS", .callingCode = calling, .BaseType = base, .Controltype = 1,
                 .commincomeplac = IncomeHead, .postageincomeplac = IncomeHead, .miscincomeplac = IncomeHead, .negochgplac = IncomeHead,
                 .commpaidplac = IncomeHead, .postagepaidplac = IncomeHead, .miscpaidplac = IncomeHead, .interestrecplac = IncomeHead,
                 .odintrecvplac = IncomeHead, .chqreturnchrgplac = IncomeHead, .rebateexpplac = IncomeHead, .IntReceivable = IncomeHead,
                 .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead}
             Assert.True(control.IsValid(), control.ErrorStr)
             Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(control.GetRecForBaseAndCallingCode(3, "J22"))
+            Assert.True(control.GetRecForBaseAndCallingCode(base, calling))
         End If
         Assert.Equal(BillsHead, control.GlNo)
         Return control
@@ -74,14 +76,7 @@ Public Class BillsJobTests
 
     Private Shared Sub ObcScenario()
         FourDigitBranch(Br, "J22 BRANCH")
-        Dim control As bBillsControl = OutwardControl()
-        Dim branch As New bBillsControlBranch
-        If Not branch.GetRecord(Br, control.Code) Then
-            branch = New bBillsControlBranch With {.BranchCode = Br, .Code = control.Code, .BaseType = control.BaseType,
-                .callingCode = control.callingCode, .lastrunningNo = 1}
-            Assert.True(branch.IsValid(), branch.ErrorStr)
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        End If
+        Dim control As bBillsControl = BranchControl(OutwardControl())
 
         Dim params As New bBankParameters
         Assert.True(params.GetRecord())
@@ -113,6 +108,58 @@ Public Class BillsJobTests
             .OBCdate = WorkingDate, .Acno = acno, .billnumber = "INV" & CInt(amount), .BillDate = WorkingDate, .lrnumber = "LR" & CInt(amount),
             .lrdate = WorkingDate, .billamount = amount, .goodsvalue = amount, .bywhom = "J22 TRANSPORT", .transportname = "J22 TRANSPORT",
             .actname = "J22 DRAWEE", .duedaysfrom = 1, .DueDate = WorkingDate.AddDays(30), .Operator_Renamed = 1}
+    End Function
+
+    ' The control's running numbers at the branch, entered once.
+    Private Shared Function BranchControl(ByVal control As bBillsControl) As bBillsControl
+        Dim branch As New bBillsControlBranch
+        If Not branch.GetRecord(Br, control.Code) Then
+            branch = New bBillsControlBranch With {.BranchCode = Br, .Code = control.Code, .BaseType = control.BaseType,
+                .callingCode = control.callingCode, .lastrunningNo = 1}
+            Assert.True(branch.IsValid(), branch.ErrorStr)
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Return control
+    End Function
+
+    <Fact>
+    Public Sub AnInwardBillIsBookedForCollection()
+        Client.Run(AddressOf IbcScenario)
+    End Sub
+
+    ' Inward bills sent by another bank on a drawee of ours, booked (base type 4, IBC).
+    Private Shared Sub IbcScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim control As bBillsControl = BranchControl(OutwardControl(4, "J22I"))
+        Dim params As New bBankParameters
+        Assert.True(params.GetRecord())
+        For Each amount In {30000D, 8000D}
+            Dim bill As bibc = NewIbc(control, amount)
+            Assert.True(bill.IsValid(), bill.ErrorStr)
+            ' The screen checks the booking and saves it as a lodgement (bibc.FillRs writes the row only then).
+            bill.OperationType = EnumClass.EnIBcOperationType.IbcIbcLodgement
+            Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
+            ' Lodgement leaves the status empty, so dIBC.GetRecord (status not null) can't read it yet.
+            Dim saved As DataTable = Rows("select billamount, ibcyear from ibc where branchcode = " & Br & " and ibctype = " &
+                control.Code & " and ibcnumber = " & bill.ibcnumber)
+            Assert.Equal(1, saved.Rows.Count)
+            Assert.Equal(amount, CDec(saved.Rows(0)("billamount")))
+            Assert.Equal(Year(CDate(params.YearEndDate)), CInt(saved.Rows(0)("ibcyear")))
+        Next
+
+        Dim bad As bibc = NewIbc(control, 500D)
+        bad.PartyName = ""
+        Assert.False(bad.IsValid())
+        Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0784") & "|", bad.ErrorStr)
+    End Sub
+
+    ' The booking screen: the sending party and its lorry receipt; the number shown is the next one.
+    Private Shared Function NewIbc(ByVal control As bBillsControl, ByVal amount As Decimal) As bibc
+        Return New bibc With {.OperationType = EnumClass.EnIBcOperationType.BookingEntry, .BranchCode = Br, .ibctype = control.Code,
+            .BaseType = control.BaseType, .ibcnumber = 1, .ibcdate = WorkingDate, .PartyName = "J22 SENDING BANK",
+            .billnumber = "IB" & CInt(amount), .BillDate = WorkingDate, .lrnumber = "ILR" & CInt(amount), .lrdate = WorkingDate,
+            .goodsvalue = amount, .billamount = amount, .transportname = "J22 TRANSPORT", .nodenumber = 3, .Operator_Renamed = 1, .yourreference = "REF" & CInt(amount),
+            .draweename = "J22 DRAWEE", .acceptorname = "J22 DRAWEE", .recbank = 999999}
     End Function
 
     <Fact>
