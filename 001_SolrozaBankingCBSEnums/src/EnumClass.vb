@@ -1054,8 +1054,8 @@ Public Class EnumClass
         bstCashCredit
         Borrowings
         BranchCash
-        LoanAccounts
-        LoansAndAdvances
+        LoanAccounts = 5
+        LoansAndAdvances = 57
         GLPL
         SecuredAdvances
         StaffLoans
