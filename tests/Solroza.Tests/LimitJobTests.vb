@@ -21,6 +21,10 @@ Public Class LimitJobTests
         LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
         Dim sb As Double = LoanJobTests.OpenAccount("MEERA PATEL", 10, 0)
         Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", LoanJobTests.LoanType, 0)
+        ' The loan is passed with its loan details, as the code passes one (its schedule starts from them).
+        Assert.True(New bLoanDetails With {.Acno = adv, .BranchCode = LoanJobTests.Br, .Principle = 50000D, .NumberOfInst = 12,
+            .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 4167D, .FirstInstDate = LoanJobTests.WorkingDate.AddMonths(1),
+            .NextInstDate = LoanJobTests.WorkingDate.AddMonths(1), .LoanMaturityDate = LoanJobTests.WorkingDate.AddMonths(12)}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         LoanJobTests.PassAccount(adv)
         Dim custNo As Integer = New bAccounts().gCustomerID(adv)
 

@@ -135,7 +135,8 @@ Public Class LoanJobTests
         Assert.True(pcBack.CheckAcNoExitsInPrecloser(CLng(loan)))
     End Sub
 
-    ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used.
+    ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the
+    ' account's parts initialised first, as the code's own callers pass one.
     Friend Shared Sub PassAccount(ByVal acno As Double)
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("j19loan") Then
@@ -147,6 +148,7 @@ Public Class LoanJobTests
             Assert.True(user.GetRecordbyAlphacode("j19loan"))
         End If
         Dim pass As New bAccounts With {.Supervisor = user.code, .AuthoNode = 3}
+        pass.NewAccountInitialise()
         Assert.True(pass.Pass(acno), pass.ErrorStr)
     End Sub
 
