@@ -55,7 +55,8 @@ Public Class BrivoToTests
     End Sub
 
     ' Issue 28: an inward RTGS/NEFT file of two rows, one to an SB account and one to a loan account, posted
-    ' through the web method in the host (both legs of each row, rows flagged); a second call finds nothing.
+    ' through the web method in the host (both legs of each row, rows flagged, the loan row split by
+    ' FillLoanInfo); a second call finds nothing.
     ' The host runs from a copy of the site with the client's connection file and the RTGS settings.
     Private Const FileID As Integer = 2801
     Private Const InHead As Double = 9999001002801
@@ -124,6 +125,10 @@ Public Class BrivoToTests
         End If
         dblSb = OpenAccount("NEHA JOSHI", 10)
         dblLoan = OpenAccount("NEHA JOSHI", 50)
+        ' The loan's details, from which the posting splits its repayment (FillLoanInfo).
+        Assert.True(New bLoanDetails With {.Acno = dblLoan, .BranchCode = Br, .Principle = 18000D, .NumberOfInst = 12, .InstFrequency = 1,
+            .InstallmentType = 1, .InstalmentAmount = 1500D, .FirstInstDate = #1/14/2027#, .NextInstDate = #1/14/2027#,
+            .LoanMaturityDate = #12/14/2027#}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         sUtr = "UTR" & Now.ToString("HHmmssfff")
         Dim db As New Db
         Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0")
@@ -150,6 +155,13 @@ Public Class BrivoToTests
             Assert.Equal(2, legs.Rows.Count)
             Assert.Equal(CDbl(r("UpdAcNo")), CDbl(legs.Select("AcNo <> " & PoolHead)(0)("AcNo")))
         Next
+        ' The loan row goes as a loan voucher with its split (nothing due yet: charges, penal and interest 0,
+        ' all 1500 to principal) in the voucher's special particulars.
+        Dim spl As DataTable = New Db().Table("SELECT d.VoucherType, t.MOFParticulars, t.MOFAmount FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblLoan)
+        Assert.Equal(1, spl.Rows.Count)
+        Assert.Equal(CInt(EnumClass.VoucherTypesEnum.Loan), CInt(spl.Rows(0)("VoucherType")))
+        Assert.Equal({0D, 0D, 0D, 1500D}, CStr(spl.Rows(0)("MOFParticulars")).Split("|"c).Skip(5).Take(4).Select(Function(v) CDec(v)).ToArray())
+        Assert.Equal(1500D, CDec(spl.Rows(0)("MOFAmount")))
     End Sub
 
     ' An authorised customer with an account of the type at the branch, as the account opening screen saves it.
