@@ -335,7 +335,7 @@ Public Class ReturnsJobTests
             codes.Add(q.Code)
         Next
         Dim listed = New bRequestQueue().GetRecordForCheque().Rows.Cast(Of DataRow).Where(Function(r) CDbl(r("AcNo")) = ac.AcNo)
-        Assert.Equal(codes, listed.Select(Function(r) CInt(r("Code"))).ToList())
+        Assert.Equal(codes, listed.Select(Function(r) CInt(r("Code"))).OrderBy(Function(c) c).ToList()) ' the list has no order of its own
         Assert.Equal("NITA SEN", listed.First()("AccountName"))
         Assert.True(New bRequestQueue().IsReqeustPending(CLng(ac.AcNo), 1))
 
