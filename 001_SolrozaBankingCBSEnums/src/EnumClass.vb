@@ -1029,8 +1029,8 @@ Public Class EnumClass
         SBCA
         KhataBook
         DailyDeposit
-        FixedDeposit
-        Subsidiary
+        FixedDeposit = 6
+        Subsidiary = 32
         General
         BankCustomer
         eODAccount
