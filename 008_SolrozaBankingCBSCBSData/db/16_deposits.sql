@@ -77,11 +77,11 @@ CREATE TABLE FDInterestRate (
 GO
 
 -- Starting row: the FD account type the code only reads (no class inserts an AccountType row): type 20,
--- BaseType 0 (deposit), scheme nature F (fixed: the interest run reads it), 1 to 120 months, amounts in
+-- BaseType 6 (term deposit, as the code compares it), scheme nature F (fixed: the interest run reads it), 1 to 120 months, amounts in
 -- multiples of 100.
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, SchemeNature, DepositPeriodUnit, MinimumPeriod, MaximumPeriod,
   MinimumAmount, MaximumAmount, MultipleOfAmount, CalculateMaturityAmount) VALUES
-  (20, 'INR', 0, 'FIXED DEPOSIT', 'FD', 'F', 'M', 1, 120, 1000, 10000000, 100, 1)
+  (20, 'INR', 6, 'FIXED DEPOSIT', 'FD', 'F', 'M', 1, 120, 1000, 10000000, 100, 1)
 GO
 
 -- FD receipt stock: one row a series of receipt numbers (Auto numbered by dFDStock.InsertUpdateRecord).
