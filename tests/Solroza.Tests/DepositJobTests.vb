@@ -6,11 +6,14 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
-' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed.
+' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
+' at the deposit branch, two FDs opened from SB by transfer and the older one's premature closure values.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const Pattern As Short = 16
+    Private Const Br As Integer = DailyDepositJobTests.Br
+    Private Const FundsHead As Double = 9999001001601
 
     <Fact>
     Public Sub AnFDRatePatternGivesTheRateOfItsSlab()
@@ -122,6 +125,65 @@ Public Class DepositJobTests
         Assert.True(New bFDStock().PassReject(stock.Auto_Renamed, Checker(), EnumClass.TransactionPassRejectEnum.Pass))
         Assert.True(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
         Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 100))
+    End Sub
+
+    <Fact>
+    Public Sub FDsOpenedFromSBByTransferAreClosedPrematurelyAtThePatternsPrematureRate()
+        Client.Run(AddressOf TransferScenario)
+    End Sub
+
+    ' At the deposit branch (DailyDepositJobTests.Br): an SB account funded with 20000 from a GL head by
+    ' transfer; two FDs of 12 months on pattern 16, each entered with its deposit row and credited by a
+    ' passed transfer from the SB account: 10000 made today, 5000 made 7 months ago. Both balances follow.
+    ' The older one read back as of the working date is premature: the pattern's premature rate for 12
+    ' months (6.5 against 7.5, the code's penalty) on its 214 days, 190.55, rounded to the rupee as the
+    ' branch's type parameters ask: 191. A plain credit voucher on an FD account is refused.
+    Private Shared Sub TransferScenario()
+        EnterRatePattern()
+        DailyDepositJobTests.OpenBranch()
+        OpenHead(FundsHead, "J16 FD FUNDS", Br)
+        Dim cust As Integer = DailyDepositJobTests.NewCustomer("KIRAN DAS")
+        Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "KIRAN DAS", 10)
+        GovernmentJobTests.Transfer(Br, FundsHead, sb, 20000D, "J16 FUNDS")
+        Dim fds As New List(Of Double)
+        For Each d In {New With {.Amount = 10000D, .Opened = WorkingDate}, New With {.Amount = 5000D, .Opened = WorkingDate.AddMonths(-7)}}
+            Dim fd As Double = DailyDepositJobTests.OpenAccount(cust, "KIRAN DAS", 20)
+            Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = d.Amount, .DepositDate = d.Opened,
+                .DateOfDeposit = d.Opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+                .InterestRate = 7.5D, .MaturityDate = d.Opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = d.Amount * 1.075D}
+            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim sbBefore As Decimal = Balance(sb)
+            OpenByTransfer(sb, fd, d.Amount)
+            Assert.Equal(sbBefore - d.Amount, Balance(sb))
+            ' A term deposit's balance is its deposit row (the code sums DepositAmount for base type 6).
+            Dim back As New bDepositMaster
+            Assert.True(back.GetRecord(fd, 1))
+            Assert.Equal(d.Amount, back.DepositAmount)
+            fds.Add(fd)
+        Next
+        Dim early As New bDepositMaster
+        Assert.True(early.GetRecord(fds(1), 1))
+        Assert.True(early.IsPreMature)
+        Assert.Equal(7S, early.PreMatureMonths)
+        Assert.Equal(6.5F, early.PreMatureInterestRate)
+        Assert.Equal(191D, early.PreMatureInterest)
+    End Sub
+
+    ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
+    Private Shared Sub OpenByTransfer(ByVal sb As Double, ByVal fd As Double, ByVal amount As Decimal)
+        Dim dr As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J16 FD OPENING")
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = GovernmentJobTests.Voucher(Br, fd, EnumClass.TransactionNatureEnum.Credit, amount, "J16 FD OPENING")
+        cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber : cr.DepositNumber = 1
+        ' A plain credit voucher on a term deposit account is refused by the code's check.
+        Assert.False(cr.IsValid())
+        Assert.Equal(cr.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0047") & "|", cr.ErrorStr)
+        cr.VoucherType = EnumClass.VoucherTypesEnum.Term_Deposit_Transfer_Deposit
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, Br), autho.ErrorStr)
     End Sub
 
     Private Shared Function NewCustomer(ByVal name As String) As Integer
