@@ -6481,7 +6481,7 @@ Public Class EnumClass
         BaseTermDeposit
         bCashcertificate
         bCurrent
-        bOtherdeposit
+        bOtherdeposit = 6
         bPL = 1
         bSBcd = 2
         bSuraksha = 7
