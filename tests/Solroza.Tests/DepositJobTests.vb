@@ -137,7 +137,8 @@ Public Class DepositJobTests
     ' passed transfer from the SB account: 10000 made today, 5000 made 7 months ago. Both balances follow.
     ' The older one read back as of the working date is premature: the pattern's premature rate for 12
     ' months (6.5 against 7.5, the code's penalty) on its 214 days, 190.55, rounded to the rupee as the
-    ' branch's type parameters ask: 191. A plain credit voucher on an FD account is refused.
+    ' branch's type parameters ask: 191; its principal goes back to SB by a premature transfer voucher.
+    ' A plain credit voucher on an FD account is refused.
     Private Shared Sub TransferScenario()
         EnterRatePattern()
         DailyDepositJobTests.OpenBranch()
@@ -167,6 +168,19 @@ Public Class DepositJobTests
         Assert.Equal(7S, early.PreMatureMonths)
         Assert.Equal(6.5F, early.PreMatureInterestRate)
         Assert.Equal(191D, early.PreMatureInterest)
+        ' Its premature closure: Dr the deposit (premature transfer to SB) / Cr SB, passed.
+        Dim sb0 As Decimal = Balance(sb)
+        Dim dr As bDailyTransactions = GovernmentJobTests.Voucher(Br, fds(1), EnumClass.TransactionNatureEnum.TransferDebit, 5000D, "J16 FD CLOSURE")
+        dr.VoucherType = EnumClass.VoucherTypesEnum.Term_Deposit_Premature_Transfer_to_SB : dr.DepositNumber = 1
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.Credit, 5000D, "J16 FD CLOSURE")
+        cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, Br), autho.ErrorStr)
+        Assert.Equal(sb0 + 5000D, Balance(sb))
     End Sub
 
     ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
