@@ -1029,8 +1029,8 @@ Public Class EnumClass
         SBCA
         KhataBook
         DailyDeposit
-        FixedDeposit
-        Subsidiary
+        FixedDeposit = 6
+        Subsidiary = 32
         General
         BankCustomer
         eODAccount
@@ -6481,7 +6481,7 @@ Public Class EnumClass
         BaseTermDeposit
         bCashcertificate
         bCurrent
-        bOtherdeposit
+        bOtherdeposit = 6
         bPL = 1
         bSBcd = 2
         bSuraksha = 7
