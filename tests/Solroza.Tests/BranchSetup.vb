@@ -11,19 +11,10 @@ Friend Module BranchSetup
     ' A branch entered once as a copy of branch 1, with the head office (branch 9999) and a passing
     ' limit for the starting admin (level 9); savings accounts may take their first entry by transfer.
     Public Sub FourDigitBranch(ByVal code As Integer, ByVal name As String)
-        For Each b As KeyValuePair(Of Integer, String) In {New KeyValuePair(Of Integer, String)(9999, "HEAD OFFICE"), New KeyValuePair(Of Integer, String)(code, name)}
-            Dim br As New bBranchMaster
-            If br.GetRecord(b.Key) Then Continue For
-            Assert.True(br.GetRecord(1))
-            br.Code = b.Key : br.Name = b.Value : br.AlphaCode = If(b.Key = 9999, "HO", "B" & code)
-            Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Next
+        CopyBranch(9999, "HEAD OFFICE", "HO")
+        CopyBranch(code, name, "B" & code)
         SetPassingLimit(9, 1000000D, code)
-        Dim sb As New bAccountType
-        Assert.True(sb.GetRecord(10, "INR"))
-        If sb.FirstEntryTrfAllowed = 1 Then Return
-        sb.FirstEntryTrfAllowed = 1
-        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        FirstEntryByTransfer()
     End Sub
 
     ' An authorised customer (of the income tax code) with a passed account of the type at the branch.

@@ -114,7 +114,7 @@ Public Class BrivoToTests
     ' missing import screen enters them: no class of the library writes RTGSNEFTInTrn).
     Private Shared Sub InwardFileScenario()
         CreatePostingProcedures()
-        RemittanceJobTests.CopyBranch(Br, "J28 BRANCH", "J28")
+        CopyBranch(Br, "J28 BRANCH", "J28")
         OpenHead(InHead, "RTGS INWARD", Br)
         OpenHead(PoolHead, "RTGS POOL", Br)
         Dim inr As New bCurrency

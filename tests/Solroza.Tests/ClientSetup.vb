@@ -75,4 +75,24 @@ Friend Module ClientSetup
         Return user.Code
     End Function
 
+    ' A branch entered once as a copy of branch 1 (same working date and grade); online sets it on line
+    ' (the data layer reads HODesignatedStatus 0 as off-line).
+    Public Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String, Optional ByVal online As Boolean = False)
+        Dim b As New bBranchMaster
+        If b.GetRecord(code) Then Return
+        Assert.True(b.GetRecord(1))
+        b.Code = code : b.Name = name : b.AlphaCode = alpha
+        If online Then b.HODesignatedStatus = CType(1, EnumClass.BranchStatusEnum)
+        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' Accounts of the type (savings, 10, unless given) may take their first entry by transfer.
+    Public Sub FirstEntryByTransfer(Optional ByVal acType As Short = 10)
+        Dim t As New bAccountType
+        Assert.True(t.GetRecord(acType, "INR"))
+        If t.FirstEntryTrfAllowed = 1 Then Return
+        t.FirstEntryTrfAllowed = 1
+        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
 End Module

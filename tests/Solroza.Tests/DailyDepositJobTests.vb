@@ -162,19 +162,10 @@ Public Class DailyDepositJobTests
     ' Branch Br (and head office 9999) entered once as copies of branch 1, admin's passing limits there;
     ' savings accounts may take their first entry by transfer.
     Friend Shared Sub OpenBranch()
-        For Each b In {New With {.Code = 9999, .Name = "HEAD OFFICE", .Alpha = "HO"}, New With {.Code = Br, .Name = "DEPOSIT BRANCH", .Alpha = "DEP"}}
-            Dim branch As New bBranchMaster
-            If branch.GetRecord(b.Code) Then Continue For
-            Assert.True(branch.GetRecord(1))
-            branch.Code = b.Code : branch.Name = b.Name : branch.AlphaCode = b.Alpha
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Next
+        CopyBranch(9999, "HEAD OFFICE", "HO")
+        CopyBranch(Br, "DEPOSIT BRANCH", "DEP")
         SetPassingLimit(9, 100000D, Br)
-        Dim sb As New bAccountType
-        Assert.True(sb.GetRecord(10, "INR"))
-        If sb.FirstEntryTrfAllowed = 1 Then Return
-        sb.FirstEntryTrfAllowed = 1
-        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        FirstEntryByTransfer()
     End Sub
 
 End Class

@@ -77,12 +77,12 @@ Public Class ElectronicPaymentJobTests
     ' The branch's one SB account, opened and funded once by transfer: the transfers of this branch post legs
     ' with a cash scroll number, which a later transfer batch of the branch with the same number would take up.
     Private Shared Function FundedSb() As Double
-        RemittanceJobTests.CopyBranch(Br, "J14 BRANCH", "J14")
+        CopyBranch(Br, "J14 BRANCH", "J14")
         SetPassingLimit(9, 100000D, Br)
         Dim sb As Double = New bAccounts().GetLastAccountNo(Br, 10)
         If sb <> 0 Then Return sb
         OpenHead(FundHead, "J14 FUNDING", Br)
-        RemittanceJobTests.FirstEntryByTransfer()
+        FirstEntryByTransfer()
         sb = RemittanceJobTests.OpenSb("MEENA IYER", Br)
         Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, RemittanceJobTests.Transfer(FundHead, sb, 50000D, Nothing, Br), Br), fund.ErrorStr)

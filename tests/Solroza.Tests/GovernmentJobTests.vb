@@ -21,7 +21,7 @@ Public Class GovernmentJobTests
 
     Private Shared Sub GovernmentScenario()
         CreatePostingProcedures()
-        InterBranchJobTests.CopyBranch(Br, "J30 BRANCH", "J30")
+        CopyBranch(Br, "J30 BRANCH", "J30")
         SetPassingLimit(9, 1000000D, Br)
         OpenHead(TaxHead, "J30 OLTAS COLLECTIONS", Br)
         OpenHead(PensionHead, "J30 PENSION PAYMENTS", Br)
@@ -139,15 +139,6 @@ Public Class GovernmentJobTests
         Assert.True(autho.PassTrn(Br, v.TrnAuto), autho.ErrorStr)
         Return v.TrnAuto
     End Function
-
-    ' Savings accounts (type 10) may take their first entry by transfer.
-    Friend Shared Sub FirstEntryByTransfer()
-        Dim sbType As New bAccountType
-        Assert.True(sbType.GetRecord(10, "INR"))
-        If sbType.FirstEntryTrfAllowed = 1 Then Return
-        sbType.FirstEntryTrfAllowed = 1
-        Assert.True(sbType.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-    End Sub
 
     ' Dr one account / Cr the other as one transfer scroll at the branch, passed; gives the credit
     ' voucher's number (and the debit's in drAuto).

@@ -126,13 +126,4 @@ Public Class InterBranchJobTests
         Assert.True(h.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' A branch entered once as a copy of branch 1.
-    Friend Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
-        Dim b As New bBranchMaster
-        If b.GetRecord(code) Then Return
-        Assert.True(b.GetRecord(1))
-        b.Code = code : b.Name = name : b.AlphaCode = alpha
-        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
-
 End Class

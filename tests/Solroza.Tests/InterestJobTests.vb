@@ -18,9 +18,9 @@ Public Class InterestJobTests
 
     Private Shared Sub InterestScenario()
         CreatePostingProcedures()
-        LoanJobTests.CopyBranch(LoanJobTests.Br)
+        CopyBranch(LoanJobTests.Br, "J19 BRANCH", "J19", True)
         SetPassingLimit(9, 1000000D, LoanJobTests.Br)
-        LoanJobTests.FirstEntryByTransfer(10)
+        FirstEntryByTransfer(10)
         OpenHead(FundHead, "J18 FUNDING", LoanJobTests.Br)
 
         ' The interest run needs credit, debit or against-clearing interest ticked.

@@ -15,9 +15,9 @@ Public Class LimitJobTests
 
     Private Shared Sub LimitScenario()
         CreatePostingProcedures()
-        LoanJobTests.CopyBranch(LoanJobTests.Br)
+        CopyBranch(LoanJobTests.Br, "J19 BRANCH", "J19", True)
         SetPassingLimit(9, 1000000D, LoanJobTests.Br)
-        LoanJobTests.FirstEntryByTransfer(10) : LoanJobTests.FirstEntryByTransfer(LoanJobTests.LoanType)
+        FirstEntryByTransfer(10) : FirstEntryByTransfer(LoanJobTests.LoanType)
         LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
         Dim sb As Double = LoanJobTests.OpenAccount("MEERA PATEL", 10, 0)
         Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", LoanJobTests.LoanType, 0)
@@ -81,7 +81,7 @@ Public Class LimitJobTests
     Private Shared Function BankCreditLine() As Integer
         Dim l As New bBankCreditLine
         If l.GetRecord(1) Then Return 1
-        LoanJobTests.CopyBranch(9999, "HEAD OFFICE", "HO")
+        CopyBranch(9999, "HEAD OFFICE", "HO", True)
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
         If bank.TotalLimitForSanction < 10000000D Then

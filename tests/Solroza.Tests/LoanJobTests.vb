@@ -24,7 +24,7 @@ Public Class LoanJobTests
 
     Private Shared Sub LoanScenario()
         CreatePostingProcedures()
-        CopyBranch(Br)
+        CopyBranch(Br, "J19 BRANCH", "J19", True)
         FirstEntryByTransfer(10) : FirstEntryByTransfer(LoanType)
         SetPassingLimit(9, 1000000D, Br)
         Dim sb As Double = OpenAccount("RAVI KUMAR", 10, 0)
@@ -188,25 +188,6 @@ Public Class LoanJobTests
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J19 LOAN", .OperatorID = 1, .EntryNode = 3}
     End Function
-
-    ' Accounts of the type may take their first entry by transfer (the disbursement is one).
-    Friend Shared Sub FirstEntryByTransfer(ByVal acType As Short)
-        Dim t As New bAccountType
-        Assert.True(t.GetRecord(acType, "INR"))
-        If t.FirstEntryTrfAllowed = 1 Then Return
-        t.FirstEntryTrfAllowed = 1
-        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-    End Sub
-
-    ' The branch entered once as a copy of branch 1 (same working date and grade).
-    Friend Shared Sub CopyBranch(ByVal code As Integer, Optional ByVal name As String = "J19 BRANCH", Optional ByVal alpha As String = "J19")
-        Dim b As New bBranchMaster
-        If b.GetRecord(code) Then Return
-        Assert.True(b.GetRecord(1))
-        b.Code = code : b.Name = name : b.AlphaCode = alpha
-        b.HODesignatedStatus = CType(1, EnumClass.BranchStatusEnum) ' on line: the data layer reads 0 as off-line
-        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
 
     ' An authorised customer (created once per run) with an account of the type, passed; a loan
     ' account carries its sanctioned limit.

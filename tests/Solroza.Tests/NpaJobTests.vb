@@ -26,8 +26,8 @@ Public Class NpaJobTests
             Assert.True(ind.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
         CreatePostingProcedures()
-        LoanJobTests.CopyBranch(LoanJobTests.Br)
-        LoanJobTests.FirstEntryByTransfer(10) : LoanJobTests.FirstEntryByTransfer(LoanJobTests.LoanType)
+        CopyBranch(LoanJobTests.Br, "J19 BRANCH", "J19", True)
+        FirstEntryByTransfer(10) : FirstEntryByTransfer(LoanJobTests.LoanType)
         SetPassingLimit(9, 1000000D, LoanJobTests.Br)
         LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
         Dim sb As Double = LoanJobTests.OpenAccount("MEENA DAS", 10, 0)

@@ -283,24 +283,6 @@ Public Class RemittanceJobTests
 
 
 
-    ' Savings accounts (type 10) may take their first entry by transfer.
-    Friend Shared Sub FirstEntryByTransfer()
-        Dim sb As New bAccountType
-        Assert.True(sb.GetRecord(10, "INR"))
-        If sb.FirstEntryTrfAllowed = 1 Then Return
-        sb.FirstEntryTrfAllowed = 1
-        Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-    End Sub
-
-    ' A branch entered once as a copy of branch 1 (the head office is branch 9999: the code reads branch 0 as 9999).
-    Friend Shared Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String)
-        Dim b As New bBranchMaster
-        If b.GetRecord(code) Then Return
-        Assert.True(b.GetRecord(1))
-        b.Code = code : b.Name = name : b.AlphaCode = alpha
-        Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
-
     ' An authorised customer with a passed SB account (type 10) of the branch.
     Friend Shared Function OpenSb(ByVal name As String, Optional ByVal branch As Integer = Br) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()

@@ -22,13 +22,13 @@ Public Class ThirdPartyJobTests
 
     Private Shared Sub ThirdPartyScenario()
         CreatePostingProcedures()
-        InterBranchJobTests.CopyBranch(Br, "J31 BRANCH", "J31")
+        CopyBranch(Br, "J31 BRANCH", "J31")
         SetPassingLimit(9, 1000000D, Br)
         OpenHead(InsurerHead, "J31 INSURER PREMIUMS", Br)
         OpenHead(FundHead, "J31 FUNDING", Br)
         OpenHead(CoinStock, "J31 COIN STOCK", Br)
         OpenHead(CoinIncome, "J31 COIN SALE INCOME", Br)
-        GovernmentJobTests.FirstEntryByTransfer()
+        FirstEntryByTransfer()
 
         ' The insurer's scheme.
         Dim scheme As New bInsuranceType With {.Code = 1, .CompCode = Insurer}
