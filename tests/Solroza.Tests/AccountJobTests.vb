@@ -158,37 +158,9 @@ Public Class AccountJobTests
     ' client creates the posting procedures in day-end mode; admin's passing level gets its limits).
     Friend Shared Sub Credit(ByVal acno As Double, ByVal amount As Decimal)
         Const head As Double = 9999001000706
-        Dim bank As New bBankParameters
-        Assert.True(bank.GetRecord())
-        bank.SystemLock = 1
-        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Try
-            Dim msg As String = ""
-            Assert.True(New dDailytransactions().CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(New dDailytransactions().CreateDailyTransStoredProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
-        If Not New bGLPL().GetRecord(head) Then
-            Dim ac As New bAccounts With {.AcNo = head, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR", .Name = "J06 TRANSFER DEBITS",
-                .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
-            Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-            Assert.True(New bAccountCodes With {.Acno = head, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.True(New bGLPL With {.AcNo = head, .BranchCode = 1, .IsNewGLPLEntry_UPdate = True}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        End If
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
-        If Val(branch.BranchGrade) = 0 Then
-            branch.BranchGrade = "1"
-            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        End If
-        Dim pl As New bPassingLevel
-        pl.GetRecord(9, CShort(Val(branch.BranchGrade)), "INR")
-        pl.Code = 9 : pl.BranchGrade = CShort(Val(branch.BranchGrade)) : pl.CurrencyCode = "INR"
-        If pl.CreditTransfer < amount Then
-            pl.CreditCash = 100000D : pl.CreditTransfer = 100000D : pl.DebitCash = 100000D : pl.DebitTransfer = 100000D
-            Assert.True(pl.InsertUpdateRecord())
-        End If
+        CreatePostingProcedures()
+        OpenHead(head, "J06 TRANSFER DEBITS")
+        SetPassingLimit(9, 100000D)
 
         Dim dr As bDailyTransactions = Voucher(head, EnumClass.TransactionNatureEnum.TransferDebit, amount)
         Assert.True(dr.IsValid(), dr.ErrorStr)
