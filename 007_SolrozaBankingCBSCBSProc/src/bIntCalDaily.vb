@@ -181,6 +181,9 @@ Public MustInherit Class bIntCalDaily
         NetDrIntCalculated = Math.Round(NetDrIntCalculated, 2)
         NetPnlIntCalculated = Math.Round(NetPnlIntCalculated, 2)
         If ChkAgClg <> 0 Then NetAgClIntCalculated = AgainstClearingInt(pAcno, pStart, pEnd)
+        ' With party effect the figures are stored on the account master, where the interest
+        ' application (bIntApply) reads them; the application dates stay as they are.
+        If PartyEffect = 1 Then objDIntCalc.gUpdateAcMstDtlsDuringIntCalc(pAcno, NetCrIntCalculated, NetDrIntCalculated, NetAgClIntCalculated, NetPnlIntCalculated, 0, pStart, pEnd, NetCrTaxTotals, 0, Nothing, False)
     End Sub
 
     ''' <summary>
