@@ -223,11 +223,23 @@ Partial Public Class bIntApply
 		End Set
 	End Property
 
+	''' <summary>
+	''' Applies the interest that the calculation with party effect stored on one account's master,
+	''' as on pApplyDate, with the options, operator and node set on this object: the account's
+	''' branch, type and number are the range fBrAcTypeWise posts (as the day begin does for a lien
+	''' account), its vouchers dated on the branch's working date. Returns Nothing.
+	''' </summary>
 	Public Function ApplyIntForAcNo(ByVal pAcNo As Double, ByVal pApplyDate As Object) As Object
-		
-
 		Try
-
+			ConsiderRange = True
+			txtFromAcNo = pAcNo
+			txtToAcNo = pAcNo
+			txtFromBr = gBranchCode(pAcNo)
+			txtToBr = txtFromBr
+			mvarBasetype = gBaseType(pAcNo)
+			mVarWorkingDate = FetchWorkingDate(txtFromBr)
+			ApplyDate = pApplyDate
+			fBrAcTypeWise(Me(pAcNo), Me(pAcNo))
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "ApplyIntForAcNo", g_modName)
 
