@@ -45,7 +45,7 @@ Partial Public Class bIntApply
                 vSql = " Select a.interestindcr,interestinddr,i.* from AccountMaster a, accounts b,intapplieddetails i where b.status <> 9 and  b.branchcode  between " & fSqlNum(txtFromBr) & " and " & fSqlNum(txtToBr) & " and a.acno = b.acno  and b.acno between " & fSqlNum(txtFromAcNo) & " and " & fSqlNum(txtToAcNo) & " and a.acno = i.acno and i.intapplydate = '" & CDate(ApplyDate).ToString("dd-MMM-yyyy") & "'   and (isnull(a.IntCrToOtherAc,0)=1  or isnull(a.IntDrToOtherAc,0)=1) "
             Else
                 vSql = " Select a.* from AccountMaster a, accounts b where b.status <> 9 and  b.branchcode  between " & fSqlNum(txtFromBr) & " and " & fSqlNum(txtToBr) & " and a.acno = b.acno  and b.acno between " & fSqlNum(txtFromAcNo) & " and " & fSqlNum(txtToAcNo)
-                vSql &= "  and (nvl(a.IntCrToOtherAc,0)=1  or nvl(a.IntDrToOtherAc,0)=1) "
+                vSql &= "  and (isnull(a.IntCrToOtherAc,0)=1  or isnull(a.IntDrToOtherAc,0)=1) "
             End If
 
             rsAcMst = objDInt.GetRecordSet(vSql)
