@@ -654,8 +654,9 @@ NoUpdate:
     ''' <summary>
     ''' The amount comes from GetMaxLoanDisbAmtForAllotment, and zero or less returns True with
     ''' no voucher. pDisbMode 1 posts one debit on the loan account, passed in one step. Any
-    ''' other mode posts a credit on the loan account, passed in two steps, then a contra entry
-    ''' on pTrfAcNo. The function exits with False when a PassTrn call fails.
+    ''' other mode posts a transfer debit on the loan account, passed in two steps, then the
+    ''' contra credit on pTrfAcNo. True once the vouchers are saved; False when a PassTrn call
+    ''' fails.
     ''' </summary>
     Public Function GenerateDisbVoucher(ByVal pWorkingdate As Date, ByVal pLoanAcNo As Long, ByVal pTrfAcNo As Long, ByVal pDisbMode As Short, _
                        ByVal pOprId As Integer, ByVal pSprId As Integer, ByVal pTerminalId As Integer, ByVal pBranchId As Integer, ByVal PattArrApprChg1 As String, ByVal PattArrApprChg2 As String, ByVal cApprChg As Decimal, ByVal PattArrRiskFundAmt1 As String, ByVal PattArrRiskFundAmt2 As String, ByVal cRiskFundAmt As Decimal, ByVal ServiceTaxInfo As String) As Boolean
@@ -717,10 +718,11 @@ NoUpdate:
                         End If
                         DbTrnObj = Nothing
                     End With
+                    GenerateDisbVoucher = True
                 End If
             Else
                 myDailyTrn.TrnDate = pWorkingdate
-                myDailyTrn.CrDr = TransactionNatureEnum.Credit
+                myDailyTrn.CrDr = TransactionNatureEnum.TransferDebit
                 myDailyTrn.TrnType = 3                               '-Transfer
                 myDailyTrn.AcType = Me(pLoanAcNo)
                 myDailyTrn.AcNo = pLoanAcNo
@@ -782,7 +784,7 @@ NoUpdate:
                 End If
                 ' The same transaction object is refilled for the contra leg on pTrfAcNo.
                 myDailyTrn.TrnDate = pWorkingdate
-                myDailyTrn.CrDr = TransactionNatureEnum.Advances
+                myDailyTrn.CrDr = TransactionNatureEnum.Credit
                 myDailyTrn.TrnType = 3
                 myDailyTrn.AcType = Me(pTrfAcNo)
                 myDailyTrn.AcNo = pTrfAcNo
@@ -809,7 +811,7 @@ NoUpdate:
                 myDailyTrn.ServiceTaxVoucherInfo = ""
                 myDailyTrn.MySplTrnObj = Nothing
                 '-- passing transaction
-                myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
+                GenerateDisbVoucher = myDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GenerateDisbVoucher", g_modName)
