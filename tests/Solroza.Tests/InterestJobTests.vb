@@ -5,10 +5,12 @@ Imports Solroza.Banking.CBS.Enums
 ' J18 interest, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019:
 ' two SB accounts credited with 10000 and 25000 from a GL head on 14-Dec-2026, each with its credit
 ' rate of 4% from 1-Oct-2026 (bRateMaster); the interest run's options checked (bIntCalc) and the
-' credit interest of the quarter to 31-Dec worked out day by day on their balances (bSBCAintCal).
+' credit interest of the quarter to 31-Dec worked out day by day on their balances (bSBCAintCal) and
+' stored on the account (party effect), then applied to each account (bIntApply.ApplyIntForAcNo).
 Public Class InterestJobTests
 
     Private Const FundHead As Double = 1019999001801
+    Private Const PaidHead As Double = 1019999001802
     Private Shared ReadOnly QuarterEnd As Date = #12/31/2026#
 
     <Fact>
@@ -22,13 +24,14 @@ Public Class InterestJobTests
         SetPassingLimit(9, 1000000D, LoanJobTests.Br)
         FirstEntryByTransfer(10)
         OpenHead(FundHead, "J18 FUNDING", LoanJobTests.Br)
+        InterestPaidHead()
 
         ' The interest run needs credit, debit or against-clearing interest ticked.
         Dim run As New bIntCalc With {.OptPrint = 0, .frmoptAddReplace = 1, .txtStartDate = #10/1/2026#, .txtEndDate = QuarterEnd}
         Assert.False(run.IsValid(0))
         Assert.Equal(run.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0932"), run.ErrorStr)
 
-        For Each a In {New With {.Balance = 10000D, .Interest = 19.73D}, New With {.Balance = 25000D, .Interest = 49.32D}}
+        For Each a In {New With {.Balance = 10000D, .Interest = 19.73D, .Applied = 20D}, New With {.Balance = 25000D, .Interest = 49.32D, .Applied = 49D}}
             Dim sb As Double = LoanJobTests.OpenAccount("ANIL DESAI", 10, 0)
             Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
             Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(FundHead, sb, a.Balance), LoanJobTests.Br), autho.ErrorStr)
@@ -40,12 +43,41 @@ Public Class InterestJobTests
                 .txtEndDate = QuarterEnd, .txtStartNo = sb, .txtEndNo = sb}
             Assert.True(run.IsValid(0), run.ErrorStr)
             ' 18 days (14th to 31st) at the day's balance and 4%: balance x 4 x 18 / 36500.
-            Dim calc As New bSBCAintCal With {.UserStartDate = LoanJobTests.WorkingDate, .UserEndDate = QuarterEnd, .EndDate = QuarterEnd, .ChkCredit = 1}
+            Dim calc As New bSBCAintCal With {.UserStartDate = LoanJobTests.WorkingDate, .UserEndDate = QuarterEnd, .EndDate = QuarterEnd, .ChkCredit = 1, .PartyEffect = 1}
             calc.fFindSavingsInt(sb, False)
             Assert.Equal(a.Interest, calc.NetCrIntCalculated)
             Assert.Equal(18, calc.TempIntCalcDataTable.Rows.Count)
             Assert.Equal(a.Balance, CDec(calc.TempIntCalcDataTable.Rows(17)("DrBalance")))
+
+            ' Applied as on the quarter end: the interest the calculation stored, rounded to the rupee
+            ' (the branch's credit round-off 1), is credited to the account and debited to the type's
+            ' interest-paid head; the account master's pending interest is cleared.
+            Dim paidBefore As Decimal = Balance(PaidHead)
+            Dim apply As New bIntApply With {.OperatorID = 1, .EntryNode = 3, .ChkApplyCrInt = 1}
+            apply.ApplyIntForAcNo(sb, QuarterEnd)
+            Dim ac As New bAccounts
+            Assert.True(ac.GetRecord(sb))
+            Assert.Equal(a.Balance + a.Applied, ac.AccountMaster.ClearBalance)
+            Assert.Equal(0D, ac.AccountMaster.CrInterest)
+            Assert.Equal(QuarterEnd, CDate(ac.AccountMaster.CrInterestApplDate))
+            Assert.Equal(paidBefore - a.Applied, Balance(PaidHead))
         Next
+    End Sub
+
+    Private Shared Function Balance(ByVal head As Double) As Decimal
+        Dim gl As New bGLPL
+        Assert.True(gl.GetRecord(head))
+        Return gl.ClearBalance
+    End Function
+
+    ' The savings type's interest-paid head, set once.
+    Private Shared Sub InterestPaidHead()
+        OpenHead(PaidHead, "J18 INTEREST PAID", LoanJobTests.Br)
+        Dim t As New bAccountType
+        Assert.True(t.GetRecord(10, "INR"))
+        If t.InterestPaidAccount = PaidHead Then Return
+        t.InterestPaidAccount = PaidHead
+        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
 End Class
