@@ -6,8 +6,9 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (loan type 50 of base type 5): a borrower with an SB account and a term loan of 100000
 ' sanctioned for 12 monthly instalments (the schedule the code computes read back); the loan passed,
 ' its limit of 100000 entered and passed, its disbursement scheduled and paid out to the SB account by
-' transfer within that drawing power; the first EMI repaid from SB, marked on the schedule with its
-' interest/principal split and the principal due read back; a pre-closure of the rest entered.
+' the code's disbursement voucher (transfer) within that drawing power; the first EMI repaid from SB,
+' marked on the schedule with its interest/principal split and the principal due read back; a
+' pre-closure of the rest entered.
 ' The accounts are kept at branch 1019, a copy of branch 1: the code reads an account's branch from the
 ' top of a 13-digit number (gBranchCode), and branch 1's shorter numbers make every voucher look
 ' inter-branch.
@@ -80,9 +81,11 @@ Public Class LoanJobTests
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, Br, loan, 1S, 2))
 
-        ' The 100000 is paid out to the SB account by transfer: Dr loan / Cr SB, passed as one batch.
-        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(loan, sb, 100000D), Br), autho.ErrorStr)
+        ' The scheduled 100000 is paid out to the SB account by the disbursement voucher (mode 2,
+        ' transfer): Dr loan / Cr SB, the loan leg passed by the supervisor.
+        Assert.True(disb.GenerateDisbVoucher(WorkingDate, CLng(loan), CLng(sb), 2, 1, 1, 3, Br, "", "", 0D, "", "", 0D, ""), disb.ErrorStr)
+        Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
+        Assert.Equal(0D, New dDailytransactions().GetTodaysDebit(CLng(sb)))
         Dim sbAc As New bAccounts, loanAc As New bAccounts
         Assert.True(sbAc.GetRecord(sb)) : Assert.True(loanAc.GetRecord(loan))
         Assert.Equal(100000D, sbAc.AccountMaster.ClearBalance)
