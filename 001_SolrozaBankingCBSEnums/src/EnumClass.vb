@@ -4388,7 +4388,7 @@ Public Class EnumClass
         GlAdvancePL = 1
         AbstractAnnuity
         PurwaAnnuity
-        SpecialDeposit
+        SpecialDeposit = 12
         FixedDeposit = 6
         LoanAgainstDeposit
         SbPassbook
