@@ -6478,8 +6478,8 @@ Public Class EnumClass
 
     Public Enum enumBaseType As Short
         BasePOD
-        BaseTermDeposit
-        bCashcertificate
+        BaseTermDeposit = 4
+        bCashcertificate = 2
         bCurrent
         bOtherdeposit = 6
         bPL = 1
