@@ -160,3 +160,9 @@ CREATE TABLE CustomerCreditLine (
   PRIMARY KEY (CustNo, CrLineNo)
 )
 GO
+
+-- Starting row: a cash-credit account type (BaseType 4, the code's CC/overdraft base type), which no
+-- job enters itself; its accounts draw on their limit's drawing power.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
+  (40, 'INR', 4, 'CASH CREDIT', 'CC')
+GO

@@ -4,8 +4,8 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J20 limits, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019: a
 ' borrower's security (gold, 60000) in the security master, her credit line of 500000 under the bank's
-' line, a limit of 50000 with drawing power 50000 under it on her advance account (type 50), passed; a
-' debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
+' line, a limit of 50000 with drawing power 50000 under it on her cash-credit account (type 40, base
+' type 4), passed; a debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
 Public Class LimitJobTests
 
     <Fact>
@@ -13,19 +13,16 @@ Public Class LimitJobTests
         Client.Run(AddressOf LimitScenario)
     End Sub
 
+    Private Const CcType As Short = 40
+
     Private Shared Sub LimitScenario()
         CreatePostingProcedures()
         CopyBranch(LoanJobTests.Br, "J19 BRANCH", "J19", True)
         SetPassingLimit(9, 1000000D, LoanJobTests.Br)
-        FirstEntryByTransfer(10) : FirstEntryByTransfer(LoanJobTests.LoanType)
-        LoanJobTests.MaxLimitPerAccount(LoanJobTests.LoanType, 500000D)
+        FirstEntryByTransfer(10) : FirstEntryByTransfer(CcType)
+        LoanJobTests.MaxLimitPerAccount(CcType, 500000D)
         Dim sb As Double = LoanJobTests.OpenAccount("MEERA PATEL", 10, 0)
-        Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", LoanJobTests.LoanType, 0)
-        ' The loan is passed with its loan details, as the code passes one (its schedule starts from them).
-        Assert.True(New bLoanDetails With {.Acno = adv, .BranchCode = LoanJobTests.Br, .Principle = 50000D, .NumberOfInst = 12,
-            .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 4167D, .FirstInstDate = LoanJobTests.WorkingDate.AddMonths(1),
-            .NextInstDate = LoanJobTests.WorkingDate.AddMonths(1), .LoanMaturityDate = LoanJobTests.WorkingDate.AddMonths(12)}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        LoanJobTests.PassAccount(adv)
+        Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", CcType, 0)
         Dim custNo As Integer = New bAccounts().gCustomerID(adv)
 
         ' Her gold, 60000, is entered as a security.
