@@ -166,3 +166,11 @@ GO
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
   (40, 'INR', 4, 'CASH CREDIT', 'CC')
 GO
+
+-- The gold rate of a day (bGoldRate / dGoldRate: where EffectiveDate = the date).
+IF OBJECT_ID('GoldRate') IS NULL
+CREATE TABLE GoldRate (
+  EffectiveDate datetime NOT NULL PRIMARY KEY,
+  Rate money
+)
+GO

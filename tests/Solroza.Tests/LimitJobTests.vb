@@ -3,9 +3,10 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J20 limits, run as the client runs it on the SQL Server stand-in at the loan test's branch 1019: a
-' borrower's security (gold, 60000) in the security master, her credit line of 500000 under the bank's
-' line, a limit of 50000 with drawing power 50000 under it on her cash-credit account (type 40, base
-' type 4), passed; a debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
+' borrower's security (10 g of gold at the day's gold rate of 6000, 60000) in the security master, her
+' credit line of 500000 under the bank's line, a limit of 50000 under it on her cash-credit account
+' (type 40, base type 4) against the gold at a margin of 10%, whose drawing power the code raises to
+' 54000, passed; a debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
 Public Class LimitJobTests
 
     <Fact>
@@ -25,10 +26,17 @@ Public Class LimitJobTests
         Dim adv As Double = LoanJobTests.OpenAccount("MEERA PATEL", CcType, 0)
         Dim custNo As Integer = New bAccounts().gCustomerID(adv)
 
-        ' Her gold, 60000, is entered as a security.
+        ' The day's gold rate, 6000 a gram, entered once in the gold-rate master and read back for the date.
+        Dim rate As New bGoldRate
+        If Not rate.GetRecord(LoanJobTests.WorkingDate) Then
+            Assert.True(New bGoldRate With {.EffectiveDate = LoanJobTests.WorkingDate, .Rate_Renamed = 6000D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(rate.GetRecord(LoanJobTests.WorkingDate))
+        End If
+        Assert.Equal(6000D, rate.Rate_Renamed)
+        ' Her 10 g of gold at that rate is entered as a security.
         Dim sec As New bSecurityMaster
         sec.CustomerNo = custNo : sec.BranchCode = LoanJobTests.Br : sec.SecurityBaseCode = 1 : sec.SecurityId = sec.GetNextSecurityID()
-        sec.SecurityAmount = 60000D : sec.EntryOpr = 1 : sec.EntryNode = 3 : sec.EntryTime = LoanJobTests.WorkingDate
+        sec.SecurityAmount = 10 * rate.Rate_Renamed : sec.EntryOpr = 1 : sec.EntryNode = 3 : sec.EntryTime = LoanJobTests.WorkingDate
         Assert.True(sec.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim secBack As New bSecurityMaster
         Assert.True(secBack.GetRecordBySecurityID(sec.SecurityId))
@@ -46,27 +54,29 @@ Public Class LimitJobTests
         Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
         Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
 
-        ' The limit of 50000 against it, under her credit line, gives the account its drawing power.
+        ' The limit of 50000 against the gold (stock 60000, margin 10%), under her credit line: the code
+        ' raises its drawing power to the stock less margin, 54000, which the account then carries.
         Dim lmt As bLimitAccount = LoanJobTests.Limit(adv, 50000D)
-        lmt.CustCreditLineNo = 1
+        lmt.CustCreditLineNo = 1 : lmt.StockValue = secBack.SecurityAmount : lmt.MarginPercentage = 10D
         Assert.True(lmt.IsValid(), lmt.ErrorStr)
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(54000D, lmt.DrawingPower)
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, adv, 1S, 2))
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(adv))
-        Assert.Equal(50000D, ac.AccountMaster.DrawingPower)
+        Assert.Equal(54000D, ac.AccountMaster.DrawingPower)
         Dim lineBack As New bCustomerCreditLine
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(50000D, lineBack.UsedAmount)
 
-        ' 30000 within the limit passes; 30000 more would overdraw it and is refused.
+        ' 30000 within the drawing power passes; 30000 more would overdraw it and is refused.
         Dim within As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(within.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(adv, sb, 30000D), LoanJobTests.Br), within.ErrorStr)
         Dim beyond As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Dim scroll As Integer = LoanJobTests.Transfer(adv, sb, 30000D)
         Assert.False(beyond.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, LoanJobTests.Br))
-        ' The code's own balance-short message names the 10000 the debit lacks.
-        Assert.StartsWith(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "10000.00") & "|", beyond.ErrorStr)
+        ' The code's own balance-short message names the 6000 the debit lacks.
+        Assert.StartsWith(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "6000.00") & "|", beyond.ErrorStr)
         Assert.True(ac.GetRecord(adv))
         Assert.Equal(-30000D, ac.AccountMaster.ClearBalance)
         Assert.True(New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, scroll, LoanJobTests.Br))
