@@ -4388,7 +4388,7 @@ Public Class EnumClass
         GlAdvancePL = 1
         AbstractAnnuity
         PurwaAnnuity
-        SpecialDeposit
+        SpecialDeposit = 12
         FixedDeposit = 6
         LoanAgainstDeposit
         SbPassbook
@@ -6478,8 +6478,8 @@ Public Class EnumClass
 
     Public Enum enumBaseType As Short
         BasePOD
-        BaseTermDeposit
-        bCashcertificate
+        BaseTermDeposit = 4
+        bCashcertificate = 2
         bCurrent
         bOtherdeposit = 6
         bPL = 1
