@@ -181,3 +181,41 @@ CREATE TABLE TrnCrossCurrency (
   PRIMARY KEY (DailyAuto, TrnDate, BranchCode)
 )
 GO
+
+-- Service tax logged against a charge (bSTaxApplyLog; Auto numbered per branch by dSTaxApplyLog): the
+-- day's service tax vouchers (bFriTrans) move the logged tax from the P&L head to the tax head.
+IF OBJECT_ID('STaxApplyLog') IS NULL
+CREATE TABLE STaxApplyLog (
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  RefDate datetime,
+  RefNo int,
+  ModuleID smallint,
+  Rate money,
+  ExemptionRate money,
+  LedgerCode numeric(18,0),
+  SubLedgerCode varchar(20),
+  DetailTaxFlag smallint,
+  Amount money,
+  VoucherNo int,
+  IBITNo varchar(20),
+  ChargesType smallint,
+  Charges money,
+  PatternNo varchar(10),
+  BillAmount money,
+  ExemptionAmt money,
+  PLAcno numeric(18,0),
+  TerminalID smallint,
+  AuthoInd smallint,
+  SupUserID int,
+  SupRunDate datetime,
+  OprUserId int,
+  OprRunDate datetime,
+  TaxCode smallint,
+  PartyAcno numeric(18,0),
+  Status smallint,
+  RefTable smallint,
+  PLRefNo int,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO
