@@ -2605,7 +2605,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnumTranType
-        Contra
+        Contra = 21
     End Enum
 
     Public Enum EnumUserTransactions
