@@ -49,8 +49,17 @@ Public Class ChargesJobTests
             Assert.True(issue.GenerateChargesVouchers(Br, sb, 25 * books, 1, 3, charge, charge, 1))
             PassWaiting(Br, sb)
             Assert.Equal(1000D - charge, Balance(sb))
+            ' The tax logged against the charge's debit voucher, as the code's vouchers log it.
+            Dim debit As Integer = CInt(Rows("select max(auto) from dailytransactions where branchcode = " & Br & " and acno = " & sb).Rows(0)(0))
+            Assert.True(New bFriTrans().ApplyServiceTaxLog(Br, WorkingDate, debit, charge, sb, 3, Now, 1, vinfo))
         Next
         Assert.Equal(income + 165D, Balance(IncomeHead, True))
+        ' The day's service tax vouchers move the logged tax from the income head to the tax head.
+        Dim tax0 As Decimal = Balance(TaxHead, True)
+        Dim fri As New bFriTrans With {.WorkingDate = WorkingDate, .NodeID = 3, .UserId = 1}
+        fri.GenerateServiceTaxVouchers()
+        Assert.Equal(income + 150D, Balance(IncomeHead, True))
+        Assert.Equal(tax0 + 15D, Balance(TaxHead, True))
 
         ' The second account's charge is waived and refunded; the first one's tax is reversed.
         Dim waive As New bWaiveCharges With {.Branchcode = Br, .Acno = accounts(1), .Trndate = WorkingDate,
@@ -61,7 +70,7 @@ Public Class ChargesJobTests
         reversal = New bChargesReversal With {.Branchcode = Br, .Batchid = reversal.GetNextBatchid(), .Acno = accounts(0), .Trndate = WorkingDate,
             .ChgApplyDate = WorkingDate, .ChargesAmt = 55D, .ReversalAmt = 5D, .Opr = 1, .EntryNode = 3}
         Assert.True(reversal.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        TransferAt(Br, IncomeHead, accounts(0), 5D, "J23 TAX REVERSED")
+        TransferAt(Br, TaxHead, accounts(0), 5D, "J23 TAX REVERSED")
 
         Dim saved As New bWaiveCharges
         Assert.True(saved.GetRecord(waive.Auto))
@@ -72,7 +81,8 @@ Public Class ChargesJobTests
         Assert.Equal(5D, rev.ReversalAmt)
         Assert.Equal(1000D, Balance(accounts(1)))
         Assert.Equal(950D, Balance(accounts(0)))
-        Assert.Equal(income + 50D, Balance(IncomeHead, True))
+        Assert.Equal(income + 40D, Balance(IncomeHead, True))
+        Assert.Equal(tax0 + 10D, Balance(TaxHead, True))
     End Sub
 
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
