@@ -117,6 +117,20 @@ GO
 
 -- A term deposit scheme on which TDS is calculated (no job enters account types): base type 6 is the
 -- one bTDSExemption.IsValidForExemption looks for among a customer's accounts.
-INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS) VALUES
-  (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1)
+-- Its scheme nature is fixed deposit, as bFDProvision.ApplyIntForAc looks for before applying interest.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS, SchemeNature) VALUES
+  (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1, 'F')
+GO
+
+-- Income tax codes (bIncomeTax): a code's rate and yearly interest limit, read for a customer's ITCode.
+IF OBJECT_ID('IncomeTax') IS NULL
+CREATE TABLE IncomeTax (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  Limit money,
+  Rate money,
+  Member smallint,
+  FormType smallint,
+  PRIMARY KEY (Code)
+)
 GO
