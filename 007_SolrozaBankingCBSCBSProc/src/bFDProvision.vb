@@ -766,6 +766,14 @@ Public Class bFDProvision
             objAccounts = New bAccounts
             objCustomer = New bCustomer
             objIncomeTax = New bIncomeTax
+            ' The customer's income tax code gives the rate and the yearly limit: tax is due on a
+            ' fiscal total above the limit, unless the customer is exempted (15G/15H).
+            If objAccounts.GetRecord(pAcNo) AndAlso objCustomer.GetRecord(objAccounts.CustomerNumber) AndAlso objIncomeTax.GetRecord(objCustomer.ITCode) Then
+                pRetRate = objIncomeTax.Rate_Renamed
+                If pRetRate <> 0 AndAlso pTotalFiscalAmt > objIncomeTax.Limit Then
+                    Return Not New dTDSExemption().IsTDSExemption(objAccounts.CustomerNumber)
+                End If
+            End If
             Return False
         Catch Exp As System.Exception
             Throw LANVOVEXError(Exp, "IsTDSApplicable", g_modName)
