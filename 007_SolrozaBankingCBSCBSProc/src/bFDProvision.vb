@@ -393,7 +393,7 @@ Public Class bFDProvision
 
     End Function
 
-    Private Function GetTotalIntAppliedInAcNo(ByVal pAcNo As Integer) As Decimal
+    Private Function GetTotalIntAppliedInAcNo(ByVal pAcNo As Double) As Decimal
         Try
             Dim ArrDeposit As Object
             Dim ArrDepositDetl() As Object
@@ -405,7 +405,7 @@ Public Class bFDProvision
             Dim lTable As Object
 
             dtTable = New DataTable
-            objDeposit = New bDepositMaster
+            Dim objDeposit As New bDepositMaster
             dtTable = objDeposit.GetList(pAcNo, False)
             lTable = Split(dtTable.Rows.Count, "|")
             For i = 0 To UBound(lTable) - 1
