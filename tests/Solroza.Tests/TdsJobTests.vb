@@ -50,7 +50,36 @@ Public Class TdsJobTests
         Assert.True(New bTDSExemption().PassReject(2, exempt.Auto_Renamed, EnumClass.TransactionPassRejectEnum.Pass))
         Assert.False(interest.IsTDSApplicable(fd, 12000D, rate))
         Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
+
+        ' A year's interest applied on a deposit of 100000 at 12% of each (bFDProvision): 12000 is over
+        ' the income tax code's limit, so 1200 of TDS is deducted from the second depositor; the
+        ' exempted first one gets the interest whole.
+        IncomeTaxCode()
+        For Each ac As Double In {small, fd}
+            Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = ac, .Scheme = DepositType, .DepositAmount = 100000D,
+                .DepositDate = WorkingDate.AddYears(-1), .DateOfDeposit = WorkingDate.AddYears(-1), .PeriodMonth = 24, .InterestRate = 12D,
+                .MaturityDate = WorkingDate.AddYears(1), .InterestIndicator = 2, .InterestFrequency = 4, .MaturityAmount = 124000D,
+                .Status = EnumClass.AccountStatusEnum.OpenAccount}
+            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim apply As New bFDProvision With {.IntDate = WorkingDate, .PartyEffect = True, .Operator_Renamed = 1}
+            apply.ApplyIntForAc(ac, Br)
+        Next
+        Assert.Equal({"12000.0000| Interest Receive ", "1200.0000| TDS Deduction "}, Vouchers(small))
+        Assert.Equal({"12000.0000| Interest Receive "}, Vouchers(fd))
     End Sub
+
+    ' Income tax code 24: 10% above 10000 a year (bIncomeTax), entered once.
+    Private Shared Sub IncomeTaxCode()
+        If New bIncomeTax().GetRecord(TaxCode) Then Return
+        Dim it As New bIncomeTax With {.Code = TaxCode, .Descr = "J24 INCOME TAX", .Limit = 10000D, .Rate_Renamed = 10D}
+        Assert.True(it.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    ' The amounts and particulars of the account's vouchers, in order.
+    Private Shared Function Vouchers(ByVal acno As Double) As String()
+        Return (From r As DataRow In Rows("select amount, particulars from dailytransactions where acno = " & acno & " order by auto").Rows
+                Select CDec(r(0)).ToString("0.0000") & "|" & CStr(r(1))).ToArray()
+    End Function
 
     ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
     ' and passed; the tax pattern runs to the end of the financial year (its entry ends it at the
