@@ -5,7 +5,8 @@ Imports Solroza.Banking.CBS.Enums
 ' J23 charges, run as the client runs them on the SQL Server stand-in: the cheque book issue charge
 ' (charge 5) with a flat 50 a book and a 10% service tax pattern on top, set for savings accounts of
 ' the branch's grade; two SB accounts take one and two books and are charged what the code computes;
-' the second account's charge is waived and the first's tax reversed, each refunded by transfer.
+' the logged tax goes from the income head to the tax head by the day's service tax vouchers; the
+' second account's charge is waived and the first's tax reversed, each refunded by transfer.
 Public Class ChargesJobTests
 
     Private Const Br As Integer = 1023

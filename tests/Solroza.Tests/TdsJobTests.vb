@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' pattern and an income tax pattern (10% above 10000 a year) passed; two customers of that tax code
 ' with term deposits on which TDS is calculated: 12000 of interest is over the limit and TDS of 10%
 ' is entered for it, 8000 is not; once the first customer's exemption (15G) is entered and passed, no
-' TDS is due on the same interest.
+' TDS is due on the same interest; a year's interest applied on a deposit of each deducts TDS from the
+' second only.
 Public Class TdsJobTests
 
     Private Const Br As Integer = 1024
