@@ -393,7 +393,7 @@ Public Class bFDProvision
 
     End Function
 
-    Private Function GetTotalIntAppliedInAcNo(ByVal pAcNo As Integer) As Decimal
+    Private Function GetTotalIntAppliedInAcNo(ByVal pAcNo As Double) As Decimal
         Try
             Dim ArrDeposit As Object
             Dim ArrDepositDetl() As Object
@@ -405,7 +405,7 @@ Public Class bFDProvision
             Dim lTable As Object
 
             dtTable = New DataTable
-            objDeposit = New bDepositMaster
+            Dim objDeposit As New bDepositMaster
             dtTable = objDeposit.GetList(pAcNo, False)
             lTable = Split(dtTable.Rows.Count, "|")
             For i = 0 To UBound(lTable) - 1
@@ -766,6 +766,14 @@ Public Class bFDProvision
             objAccounts = New bAccounts
             objCustomer = New bCustomer
             objIncomeTax = New bIncomeTax
+            ' The customer's income tax code gives the rate and the yearly limit: tax is due on a
+            ' fiscal total above the limit, unless the customer is exempted (15G/15H).
+            If objAccounts.GetRecord(pAcNo) AndAlso objCustomer.GetRecord(objAccounts.CustomerNumber) AndAlso objIncomeTax.GetRecord(objCustomer.ITCode) Then
+                pRetRate = objIncomeTax.Rate_Renamed
+                If pRetRate <> 0 AndAlso pTotalFiscalAmt > objIncomeTax.Limit Then
+                    Return Not New dTDSExemption().IsTDSExemption(objAccounts.CustomerNumber)
+                End If
+            End If
             Return False
         Catch Exp As System.Exception
             Throw LANVOVEXError(Exp, "IsTDSApplicable", g_modName)
