@@ -483,6 +483,9 @@ Public Class bAcTypeTransfer
                     .DepositNumber = 0
                     .EntryNode = mvarEntryNode
                     .LedgerNumber = .Accounts.Ledger
+                    ' Both legs are in the old account's currency (InitTrn leaves it set for the
+                    ' credit leg, whose IsValid refuses a blank one as cross-currency).
+                    .CurrencyCode = .Accounts.CurrencyCode
                     .OperatorID = mvarOpr
                     ' Both legs are written as already authorised, with Opr as both operator and
                     ' supervisor and EntryNode as the authorisation node.
