@@ -101,3 +101,105 @@ CREATE TABLE InActiveAccountHistory (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- One account moved to a new number of another type (bAcTypeTransfer), numbered by the database.
+CREATE TABLE AcTypeTransfer (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  FromAcNo numeric(18,0),
+  ToAcNo numeric(18,0),
+  Amount money,
+  Status smallint,
+  Authorised tinyint,
+  EntryNode smallint,
+  Opr int,
+  Spr int,
+  AuthoNode smallint,
+  TransferType smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- A second savings type (11) an SB account may be moved to; its first entry comes by transfer.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, FirstEntryTrfAllowed) VALUES
+  (11, 'INR', 2, 'SAVINGS BANK STAFF', 'SBS', 1)
+GO
+
+-- What the transfer repoints from the old number to the new (bAcTypeTransfer.UprateOtherTables):
+-- the columns other areas' tables lack, and the tables no area has made, with the columns it names.
+ALTER TABLE AccountMaster ADD FlexiAcNo numeric(18,0)
+GO
+ALTER TABLE Customer ADD RefAcno numeric(18,0)
+GO
+ALTER TABLE SecurityMaster ADD Acno numeric(18,0)
+GO
+ALTER TABLE TDLink ADD FlexiAcNo numeric(18,0)
+GO
+IF OBJECT_ID('AdvanceCheques') IS NULL CREATE TABLE AdvanceCheques (Acno numeric(18,0))
+GO
+IF OBJECT_ID('BuyerLimit') IS NULL CREATE TABLE BuyerLimit (Acno numeric(18,0))
+GO
+IF OBJECT_ID('CallBackAccountHistory') IS NULL CREATE TABLE CallBackAccountHistory (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ChargesWaiver') IS NULL CREATE TABLE ChargesWaiver (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ChequeBookDeleteHistory') IS NULL CREATE TABLE ChequeBookDeleteHistory (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ChequeBookStockTrns') IS NULL CREATE TABLE ChequeBookStockTrns (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('DocumentReceiveMaster') IS NULL CREATE TABLE DocumentReceiveMaster (Acno numeric(18,0))
+GO
+IF OBJECT_ID('FDODActivation') IS NULL CREATE TABLE FDODActivation (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ForwardBooking') IS NULL CREATE TABLE ForwardBooking (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ForwardIntChq') IS NULL CREATE TABLE ForwardIntChq (Acno numeric(18,0))
+GO
+IF OBJECT_ID('GoldSecurity') IS NULL CREATE TABLE GoldSecurity (Acno numeric(18,0))
+GO
+IF OBJECT_ID('GuaranteeCtrl') IS NULL CREATE TABLE GuaranteeCtrl (LiabilityAcNo numeric(18,0), AssetAcNo numeric(18,0), MarginAcNo numeric(18,0))
+GO
+IF OBJECT_ID('GuaranteeDocument') IS NULL CREATE TABLE GuaranteeDocument (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('GuaranteeExtendHistory') IS NULL CREATE TABLE GuaranteeExtendHistory (Acno numeric(18,0))
+GO
+IF OBJECT_ID('GuaranteeIssue') IS NULL CREATE TABLE GuaranteeIssue (Acno numeric(18,0), OtherBankAcNo numeric(18,0))
+GO
+IF OBJECT_ID('GuaranteeLimit') IS NULL CREATE TABLE GuaranteeLimit (Acno numeric(18,0))
+GO
+IF OBJECT_ID('Guardian') IS NULL CREATE TABLE Guardian (Acno numeric(18,0))
+GO
+IF OBJECT_ID('HIBUserMaster') IS NULL CREATE TABLE HIBUserMaster (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('HMenuRights') IS NULL CREATE TABLE HMenuRights (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('HTrnLmtMaster') IS NULL CREATE TABLE HTrnLmtMaster (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('HypoProduct') IS NULL CREATE TABLE HypoProduct (ACNO numeric(18,0))
+GO
+IF OBJECT_ID('IBBeneficiaryAccounts') IS NULL CREATE TABLE IBBeneficiaryAccounts (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0))
+GO
+IF OBJECT_ID('InsuranceSlabDetails') IS NULL CREATE TABLE InsuranceSlabDetails (Acno numeric(18,0))
+GO
+IF OBJECT_ID('InsuranceSlabDtl') IS NULL CREATE TABLE InsuranceSlabDtl (Acno numeric(18,0))
+GO
+IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry (Acno numeric(18,0))
+GO
+IF OBJECT_ID('InterestPaymentDetail') IS NULL CREATE TABLE InterestPaymentDetail (PayToAcno numeric(18,0))
+GO
+IF OBJECT_ID('LotteryGeneration') IS NULL CREATE TABLE LotteryGeneration (Acno numeric(18,0))
+GO
+IF OBJECT_ID('ManagerReportMapping') IS NULL CREATE TABLE ManagerReportMapping (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('OffLineTransactions') IS NULL CREATE TABLE OffLineTransactions (Acno numeric(18,0))
+GO
+IF OBJECT_ID('QISTransaction') IS NULL CREATE TABLE QISTransaction (Acno numeric(18,0))
+GO
+IF OBJECT_ID('Signatures') IS NULL CREATE TABLE Signatures (Acno numeric(18,0))
+GO
+IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (AcNo numeric(18,0))
+GO
+IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
+GO

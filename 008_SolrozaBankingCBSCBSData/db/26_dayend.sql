@@ -60,7 +60,8 @@ CREATE TABLE OCC (
   Status tinyint,
   EntryAuthorised tinyint,
   IsPurchased tinyint,
-  PurchaseAuthorised tinyint
+  PurchaseAuthorised tinyint,
+  Realised tinyint
 )
 GO
 IF OBJECT_ID('OBC') IS NULL

@@ -7,9 +7,12 @@ Imports Solroza.Banking.CBS.Enums
 ' the head (a transfer to itself refused), each closing passed by the checker: status closed and
 ' balance 0. An SB account marked inactive to 31-Dec (an end before the working date refused), the
 ' marking passed, then marked for reversal and the reversal passed: the account is regular again.
+' An SB account of branch 1025 moved to the second savings type (11, 25_closure.sql) under the same serial.
 Public Class ClosureJobTests
 
     Private Const Head As Double = 9999001002501
+    Private Const Br As Integer = 1025
+    Private Const FundHead As Double = 9999001002502
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
 
     <Fact>
@@ -79,6 +82,47 @@ Public Class ClosureJobTests
         Dim revived As New bAccounts
         Assert.True(revived.GetRecord(acno))
         Assert.Equal(EnumClass.AccountStatusEnum.Regular, revived.Status)
+    End Sub
+
+    ' The type transfer as the code's own unclaimed-account transfer does it (bFriTrans.TransferUnclaimedAc):
+    ' the record entered passed, the old account closed, then its balance moved to the new number (branch,
+    ' type, serial: the type is read from the 13-digit number, hence branch 1025).
+    <Fact>
+    Public Sub AnSbAccountIsTransferredToAnotherType()
+        Client.Run(AddressOf TypeTransferScenario)
+    End Sub
+
+    Private Shared Sub TypeTransferScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J25 BRANCH")
+        OpenHead(FundHead, "J25 FUNDING", Br)
+        Dim old As Double = OpenAccountAt(Br, "RAVI MENON")
+        TransferAt(Br, FundHead, old, 1000D, "J25 OPENING")
+
+        ' The check names the day's vouchers still on the account (the transfer itself goes ahead).
+        Dim msg As String = ""
+        Assert.False(New bAcTypeTransfer().IsvalidAcForTransfer(old, msg))
+        Assert.Equal("1 records are available into Daily Transaction file |", msg)
+
+        Dim trf As New bAcTypeTransfer With {.BranchCode = Br, .FromAcNo = old, .ToAcNo = old + 1000000, .Amount = 1000D,
+            .EntryNode = 3, .Opr = 1, .Spr = 1, .Authorised = 1, .AuthoNode = 3, .Status = 3}
+        Assert.True(trf.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim acc As New bAccounts
+        Assert.True(acc.GetRecord(old))
+        acc.Status = EnumClass.AccountStatusEnum.AccountClosed
+        acc.ClosingDate = WorkingDate
+        Assert.True(acc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(trf.TransferAccount(trf.FromAcNo, trf.ToAcNo, trf.Amount), trf.ErrorStr)
+
+        Dim moved As New bAccounts
+        Assert.True(moved.GetRecord(old + 1000000))
+        Assert.Equal(11S, moved.AcType)
+        Assert.Equal(1, CInt(moved.Status))
+        Assert.Equal(1000D, moved.AccountMaster.ClearBalance)
+        Dim closed As New bAccounts
+        Assert.True(closed.GetRecord(old))
+        Assert.Equal(EnumClass.AccountStatusEnum.AccountClosed, closed.Status)
+        Assert.Equal(0D, closed.AccountMaster.ClearBalance)
     End Sub
 
     ' Branch 9999, the head office, whose working date the closing's pass posts on (FetchWorkingDate(0)):
