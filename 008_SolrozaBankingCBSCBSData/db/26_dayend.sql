@@ -323,3 +323,12 @@ SELECT * INTO TrnDec2026 FROM DailyTransactions WHERE 1 = 0
 GO
 UPDATE BankParameters SET FirstMthTrnTableName = 'TrnDec2026', FirstMthTrnLastTrnDate = '20261231'
 GO
+
+-- The year ends done, one row a year end (dBranchDayEnd.BranchPLBalUpdateForYearEnd), numbered by the database.
+CREATE TABLE YearEndDates (
+  Auto int IDENTITY(1,1) NOT NULL,
+  WorkingDate datetime,
+  YearEndDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO

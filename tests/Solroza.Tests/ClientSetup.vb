@@ -46,13 +46,13 @@ Friend Module ClientSetup
         Assert.True(pl.InsertUpdateRecord())
     End Sub
 
-    ' A GL head of type 1: its account row with its statistical codes, then its GL/PL row with the
-    ' branch copies. Opened once; a later call finds it.
+    ' A GL head of type 1 (or a PL head, type 2): its account row with its statistical codes, then its
+    ' GL/PL row with the branch copies. Opened once; a later call finds it.
     Public Sub OpenHead(ByVal acno As Double, ByVal name As String, Optional ByVal branchCode As Integer = 1,
-                        Optional ByVal nature As EnumClass.eAccountNature = 0)
+                        Optional ByVal nature As EnumClass.eAccountNature = 0, Optional ByVal acType As Short = 1)
         Dim head As New bGLPL
         If head.GetRecord(acno) Then Return
-        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = branchCode, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+        Dim ac As New bAccounts With {.AcNo = acno, .BranchCode = branchCode, .AcType = acType, .BaseType = 1, .CurrencyCode = "INR",
             .Name = name, .OpeningDate = #12/14/2026#, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
         Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
         Assert.True(New bAccountCodes With {.Acno = acno, .BranchCode = branchCode}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))

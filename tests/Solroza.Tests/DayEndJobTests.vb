@@ -7,12 +7,16 @@ Imports Solroza.Banking.CBS.Enums
 ' The day end runs on a branch of its own (26) with two transfer batches, one left unpassed; the
 ' day begin moves the whole bank past a holiday on 15-Dec, so that scenario puts the bank and the
 ' branches back on 14-Dec, open, when it ends, on the database of its own it runs on; so does the day
-' begin from 31-Dec, which opens January's transaction table and copies December's month-end balances.
+' begin from 31-Dec, which opens January's transaction table and copies December's month-end balances,
+' and so does the year end on 31-Mar-2027 (the bank's year end): the PL heads' balances go to the
+' currency's year-end head and the day begin moves the bank's year end on by a year.
 Public Class DayEndJobTests
 
     Private Const Branch As Integer = 26
     Private Const DrHead As Double = 9999026002601
     Private Const CrHead As Double = 9999026002602
+    Private Const PlHead As Double = 9999002002603
+    Private Const InitHead As Double = 9999026002604
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Shared ReadOnly Holiday As Date = #12/15/2026#
 
@@ -126,6 +130,75 @@ Public Class DayEndJobTests
         End Try
     End Sub
 
+    ' On the bank's year end the branch's PL head's balance is taken into the year's PL balances
+    ' (PLBalances2027) and posted to the currency's PL init head; the day begin moves the year end on.
+    <Fact>
+    Public Sub TheYearEndTakesThePlHeadsToTheInitHeadAndMovesTheYearEnd()
+        Client.Run(AddressOf YearEndScenario, "cbsdaybegin")
+    End Sub
+
+    Private Shared Sub YearEndScenario()
+        Prepare()
+        OpenHead(PlHead, "J26 INTEREST INCOME", Branch, acType:=2)
+        OpenHead(InitHead, "J26 PL INIT YEAR END", Branch)
+        Dim inr As New bCurrency
+        Assert.True(inr.GetRecord("INR"))
+        If inr.InitPLGLAcno <> InitHead Then
+            inr.InitPLGLAcno = InitHead
+            Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim lastTrn As New bBranchMaster
+        Assert.True(lastTrn.GetRecord(1))
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        Dim yearEnd As Date = CDate(bank.YearEndDate)
+        Dim halfYear As Object = bank.HalfYearEndingDate, quarter As Object = bank.QuarterEndingDate
+        ' Before the year end's date the year end is refused.
+        Dim early As New bBranchDayEnd
+        Assert.False(early.IsValidForYearEnd())
+        Assert.Equal(early.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0105") & "|", early.ErrorStr)
+        Try
+            bank.WorkingDate = yearEnd
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            ' The month tables up to the year end's, as the day begins of their first days make them.
+            For m As Short = 1 To CShort(yearEnd.Month)
+                Call New dDayBegin().CreateMonthTrnTable(m, CShort(yearEnd.Year))
+            Next
+            SetBranch(1, yearEnd, Nothing)
+            SetBranch(Branch, yearEnd, Nothing)
+            PassBatch(EnumClass.TransactionPassRejectEnum.Pass, EnterBatch(50D, PlHead, yearEnd))
+            CloseBranch(yearEnd)
+
+            Dim dayEnd As New bBranchDayEnd
+            Assert.True(dayEnd.IsValidForYearEnd(), dayEnd.ErrorStr)
+            Dim where As String = " where branchcode = " & Branch & " and acno = " & PlHead
+            Dim opening As Decimal = CDec(Rows("select isnull(openingbalance, 0) from branchglpl" & where).Rows(0)(0))
+            Assert.True(dayEnd.PLBalanceInitForYearEnd(Branch, yearEnd, 1, 3))
+            ' The PL head's balance (its opening and the day's credit) is debited to it and credited to the init head.
+            Dim pl As Decimal = CDec(Rows("select closingbalance from PLBalances" & yearEnd.Year & where).Rows(0)(0))
+            Assert.Equal(opening + 50D, pl)
+            Dim init As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars like 'PL Init Year End%' and acno in (" & PlHead & "," & InitHead & ") order by crdr")
+            Assert.Equal({InitHead, PlHead}, init.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("acno"))).ToArray())
+            Assert.Equal({pl, pl}, init.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("amount"))).ToArray())
+
+            SetBankLock(1)
+            Dim newDate, oldDate As Date
+            Dim begin As New bDayBegin With {.UserId = 1, .NodeID = 3}
+            Assert.True(begin.DayBegin(newDate, oldDate), begin.ErrorMessage)
+            Assert.Equal(yearEnd.AddDays(1), newDate)
+            Dim moved As New bBankParameters
+            Assert.True(moved.GetRecord())
+            Assert.Equal(yearEnd.AddYears(1), CDate(moved.YearEndDate))
+            Assert.Equal(CDate(halfYear).AddMonths(6), CDate(moved.HalfYearEndingDate))
+        Finally
+            Restore(lastTrn.LastTrnDate)
+            bank = New bBankParameters
+            Assert.True(bank.GetRecord())
+            bank.YearEndDate = yearEnd : bank.HalfYearEndingDate = halfYear : bank.QuarterEndingDate = quarter
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End Try
+    End Sub
+
     ' The branch's day end once nothing is left unpassed: the branch is locked.
     Private Shared Sub CloseBranch(Optional ByVal day As Date = #12/14/2026#)
         Dim dayEnd As New bBranchDayEnd
@@ -198,11 +271,11 @@ Public Class DayEndJobTests
 
 
 
-    Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
-        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+    Private Shared Function EnterBatch(ByVal amount As Decimal, Optional ByVal crAc As Double = CrHead, Optional ByVal day As Date = #12/14/2026#) As Integer
+        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, day)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, day)
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
@@ -215,9 +288,9 @@ Public Class DayEndJobTests
         Assert.True(autho.PassTransferBatch(how, scroll, Branch), autho.ErrorStr)
     End Sub
 
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
+    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, Optional ByVal day As Date = #12/14/2026#) As bDailyTransactions
         Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Branch,
-            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3,
+            .TrnDate = day, .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J26 TRANSFER", .OperatorID = 1, .EntryNode = 3}
