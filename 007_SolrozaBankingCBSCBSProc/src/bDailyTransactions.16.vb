@@ -263,13 +263,15 @@ Partial Public Class bDailyTransactions
 
 			' Only status 0 entries are posted. UpdateAutho and ImmediateAuthorise take the
 			' authorised path, as do the entries an account closing's pass inserts already
-			' authorised (AccountClosing) and the two legs of an account type transfer
-			' (PouchedTransaction), and Modify takes the unauthorised path. Any other case
-			' returns True unchanged.
+			' authorised (AccountClosing), the two legs of an account type transfer
+			' (PouchedTransaction) and the system's other entries inserted already authorised
+			' (OtherTransactions: the year end's PL init legs), and Modify takes the
+			' unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
 				Or TrnProcessType = TransProcessEnum.AccountClosing _
-				Or TrnProcessType = TransProcessEnum.PouchedTransaction) And mvarStatus = 0 Then
+				Or TrnProcessType = TransProcessEnum.PouchedTransaction _
+				Or (TrnProcessType = TransProcessEnum.OtherTransactions And mvarAuthorised = 1)) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()
