@@ -180,6 +180,7 @@ Public Class DayEndJobTests
             Dim init As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars like 'PL Init Year End%' and acno in (" & PlHead & "," & InitHead & ") order by crdr")
             Assert.Equal({InitHead, PlHead}, init.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("acno"))).ToArray())
             Assert.Equal({pl, pl}, init.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("amount"))).ToArray())
+            Assert.Equal(0D, Balance(PlHead, head:=True))
 
             SetBankLock(1)
             Dim newDate, oldDate As Date
