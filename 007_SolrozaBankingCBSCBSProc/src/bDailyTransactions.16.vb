@@ -264,14 +264,18 @@ Partial Public Class bDailyTransactions
 			' Only status 0 entries are posted. UpdateAutho and ImmediateAuthorise take the
 			' authorised path, as do the entries an account closing's pass inserts already
 			' authorised (AccountClosing), the system vouchers bFriTrans inserts already authorised
-			' (ReverseCreditAfterMaturity) and, when inserted authorised, the interest application's
-			' (TDIntApplication) and a transfer's contra leg (TransferVoucher); Modify takes the
+			' (ReverseCreditAfterMaturity), the two legs of an account type transfer
+			' (PouchedTransaction) and, when inserted authorised, the interest application's
+			' (TDIntApplication), a transfer's contra leg (TransferVoucher) and the system's other
+			' entries (OtherTransactions: the year end's PL init legs); Modify takes the
 			' unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
 				Or TrnProcessType = TransProcessEnum.AccountClosing _
 				Or TrnProcessType = TransProcessEnum.ReverseCreditAfterMaturity _
-				Or ((TrnProcessType = TransProcessEnum.TDIntApplication Or TrnProcessType = TransProcessEnum.TransferVoucher) And mvarAuthorised = 1)) And mvarStatus = 0 Then
+				Or TrnProcessType = TransProcessEnum.PouchedTransaction _
+				Or ((TrnProcessType = TransProcessEnum.TDIntApplication Or TrnProcessType = TransProcessEnum.TransferVoucher _
+					Or TrnProcessType = TransProcessEnum.OtherTransactions) And mvarAuthorised = 1)) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()

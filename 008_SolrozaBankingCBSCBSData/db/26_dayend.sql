@@ -60,7 +60,8 @@ CREATE TABLE OCC (
   Status tinyint,
   EntryAuthorised tinyint,
   IsPurchased tinyint,
-  PurchaseAuthorised tinyint
+  PurchaseAuthorised tinyint,
+  Realised tinyint
 )
 GO
 IF OBJECT_ID('OBC') IS NULL
@@ -321,4 +322,13 @@ GO
 SELECT * INTO TrnDec2026 FROM DailyTransactions WHERE 1 = 0
 GO
 UPDATE BankParameters SET FirstMthTrnTableName = 'TrnDec2026', FirstMthTrnLastTrnDate = '20261231'
+GO
+
+-- The year ends done, one row a year end (dBranchDayEnd.BranchPLBalUpdateForYearEnd), numbered by the database.
+CREATE TABLE YearEndDates (
+  Auto int IDENTITY(1,1) NOT NULL,
+  WorkingDate datetime,
+  YearEndDate datetime,
+  PRIMARY KEY (Auto)
+)
 GO
