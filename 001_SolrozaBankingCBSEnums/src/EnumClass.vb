@@ -1905,7 +1905,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum CtlModuleTypeEnum
-        LoanS
+        LoanS = 5
     End Enum
 
     Public Enum CummNonCumm
