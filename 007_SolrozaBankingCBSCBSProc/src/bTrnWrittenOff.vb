@@ -790,6 +790,7 @@ Partial Public Class bTrnWrittenOff
                     .AcNo = objAcType.WrittenOfGLAcno
                     .AcType = objAcType.Code
                     .Amount = Amount
+                    .CurrencyCode = Me.CurrencyCode
                     .BranchCode = Me.BranchCode
                     .CrDr = TransactionNatureEnum.Debit
                     .VoucherType = VoucherTypesEnum.TransferCredit
