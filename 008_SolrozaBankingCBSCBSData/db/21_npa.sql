@@ -172,3 +172,27 @@ CREATE TABLE TrnWrittenOff (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- A written-off loan's dues as they stood (dTrnWrittenOff.TransferToLoanOverDueHistoryWrittenOff copies
+-- them from LoanDetails/AccountMaster/Accounts before the loan is re-planned).
+CREATE TABLE Overduehistory_writtenoff (
+  TrnDate datetime, Acno numeric(18,0), DrawingPower money, LimitAmount money, LimitRenDate datetime, DocRenDate datetime,
+  StockRenDate datetime, InstalmentAmount money, Principle money, DuePrinciple money, DueInterest money, DueCharges money,
+  RecPrinciple money, RecInterest money, RecCharges money, FirstInstDate datetime, NextInstDate datetime, LastDisbDate datetime,
+  NumberOfInst int, DueInstalment int, PaidInstalment int, InstFrequency smallint, InstallmentType smallint,
+  DueSilentInterest money, RecSilentInterest money, DueSilentPenal money, DueSilentCharges money, DuePenal money, RecPenal money,
+  LoanMaturityDate datetime, LoanRepPattern varchar(50), ShadowPrinciple money, ShadowInterest money, ShadowPenal money,
+  ShadowCharges money, CustomerNumber int, AcStatus smallint, OpeningDate datetime, ClosingDate datetime, OpeningBalance money,
+  ClearBalance money, PendingClg money, NPA smallint, NPACode smallint, NPAInterest money
+)
+GO
+
+-- A loan's repayment schedule as it stood before a write-off or renewal re-planned it (columns and order
+-- as dLimitAccount's copy from LoanRepaymentsSchedule names them).
+IF OBJECT_ID('LoanRepaySchHistory') IS NULL
+CREATE TABLE LoanRepaySchHistory (
+  BranchCode int, Acno numeric(18,0), SerialNo int, InstalmentDate datetime, Amount money, BalancePrincipal money,
+  OverdueOnDueDate money, PaymentDate datetime, InstalmentType smallint, ActiveIndicator smallint, Operator int, Status smallint,
+  Interest money, CreditAmount money, RepaySchdNo smallint, PrincipleBreakUp money, Principlerecv money, InterestRecv money
+)
+GO

@@ -67,13 +67,13 @@ Friend Module BranchSetup
     End Function
 
     ' The vouchers of the scroll that holds the account's waiting voucher, passed one by one (the
-    ' system's charge vouchers are plain debits and credits, not a transfer batch).
-    Public Sub PassWaiting(ByVal br As Integer, ByVal acno As Double)
+    ' system's charge vouchers are plain debits and credits, not a transfer batch), by the admin unless given.
+    Public Sub PassWaiting(ByVal br As Integer, ByVal acno As Double, Optional ByVal supervisor As Integer = 1)
         Dim waiting As DataTable = Rows("select auto from dailytransactions where authorised = 0 and branchcode = " & br &
             " and scrollid = (select max(scrollid) from dailytransactions where authorised = 0 and acno = " & acno & ")")
         Assert.NotEqual(0, waiting.Rows.Count)
         For Each r As DataRow In waiting.Rows
-            Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Dim autho As New bDailyTransactions With {.Supervisor = supervisor, .AuthorisationNode = 3}
             Assert.True(autho.PassTrn(br, CInt(r(0))), autho.ErrorStr)
         Next
     End Sub

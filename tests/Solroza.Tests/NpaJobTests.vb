@@ -9,7 +9,8 @@ Imports Solroza.Banking.CBS.Enums
 ' one with its first instalment 100 days before the working date (4 periods of 30 days overdue:
 ' SUB STANDARD, 15% of the debit balance provided, the account marked NPA), one 20 days overdue that
 ' stays standard; an SB account is refused as not a loan. A write-off of the NPA loan (bTrnWrittenOff)
-' entered and listed for passing, refused while the type has no written-off GL, then rejected.
+' entered and listed for passing, refused while the type has no written-off GL, then rejected; with the
+' type's written-off head set, another passed: the loan credited and re-planned on what is left.
 Public Class NpaJobTests
 
     <Fact>
@@ -57,19 +58,66 @@ Public Class NpaJobTests
         Assert.False(npa.NPAIdentificationForNonNPAWithAcType(sb, 0, WorkingDate, LoanJobTests.Br, 1, 3, False, False, err))
         Assert.Equal(npa.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1075") & "|", err)
 
-        ' A write-off of the NPA loan's 100000 entered and listed for passing; passing it is refused while
+        ' A write-off of 40000 of the NPA loan entered and listed for passing; passing it is refused while
         ' term loans have no written-off GL account, and the entry is rejected.
-        Dim wo As New bTrnWrittenOff With {.TrnDate = WorkingDate, .BranchCode = LoanJobTests.Br, .AcNo = late, .Amount = 100000D,
-            .Principle = 100000D, .Particulars = "NPA WRITE OFF", .OperatorID = 1, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 100000D}
-        Assert.True(wo.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Dim list As DataTable = wo.GetListForAutho(LoanJobTests.Br)
-        Assert.Single(list.Select("acno = " & late))
+        WrittenOffHead(0)
+        Dim wo As bTrnWrittenOff = WriteOff(late)
+        Assert.Single(wo.GetListForAutho(LoanJobTests.Br).Select("acno = " & late))
         Dim pass As New bTrnWrittenOff
         Assert.False(pass.Pass(wo.AutoNo, WorkingDate, LoanJobTests.Br, 2, 3))
         Assert.Equal("WrittenOf GL Account Not Set For This Account Type.", pass.ErrorStr)
         Assert.True(New bTrnWrittenOff().Reject(wo.AutoNo, WorkingDate, LoanJobTests.Br, 2))
         Assert.Empty(wo.GetListForAutho(LoanJobTests.Br).Select("acno = " & late))
+
+        ' With the type's written-off head set, a new entry is passed: Dr the head, Cr the loan 40000; the
+        ' loan is re-planned on the 60000 left in 6 instalments and its old dues kept in the history.
+        OpenHead(WrittenOffGl, "J21 LOANS WRITTEN OFF", LoanJobTests.Br)
+        WrittenOffHead(WrittenOffGl)
+        wo = WriteOff(late)
+        pass = New bTrnWrittenOff
+        Assert.True(pass.Pass(wo.AutoNo, WorkingDate, LoanJobTests.Br, 1, 3), pass.ErrorStr)
+        Assert.Equal(1S, pass.Authorised)
+        Dim vouchers As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars like 'WrittenOff Amount%' and (acno = " &
+            late & " or particulars like '%" & late & "') order by crdr desc")
+        Assert.Equal(2, vouchers.Rows.Count)
+        Assert.Equal(WrittenOffGl, CDbl(vouchers.Rows(0)("acno")))
+        Assert.Equal(CInt(EnumClass.TransactionNatureEnum.Debit), CInt(vouchers.Rows(0)("crdr")))
+        Assert.Equal(late, CDbl(vouchers.Rows(1)("acno")))
+        Assert.Equal(40000D, CDec(vouchers.Rows(1)("amount")))
+        ' The pair, entered as the admin's, waits for passing (J07) by the checker.
+        SetPassingLimit(1, 1000000D, LoanJobTests.Br)
+        PassWaiting(LoanJobTests.Br, late, Checker())
+        Assert.True(ac.GetRecord(late))
+        Assert.Equal(-60000D, ac.AccountMaster.ClearBalance)
+        Dim ld As New bLoanDetails
+        Assert.True(ld.GetRecord(late))
+        Assert.Equal(60000D, ld.Principle)
+        Assert.Equal(6, ld.NumberOfInst)
+        Dim before As DataRow = Rows("select clearbalance, numberofinst, npacode from overduehistory_writtenoff where acno = " & late).Rows(0)
+        Assert.Equal(-100000D, CDec(before("clearbalance")))
+        Assert.Equal(12, CInt(before("numberofinst")))
+        Assert.Equal(2, CInt(before("npacode")))
     End Sub
+
+    Private Const WrittenOffGl As Double = 9999001002101
+
+    ' Term loans' written-off GL head, set on the account type (0: none).
+    Private Shared Sub WrittenOffHead(ByVal head As Double)
+        Dim t As New bAccountType
+        Assert.True(t.GetRecord(LoanJobTests.LoanType, "INR"))
+        If t.WrittenOfGLAcno = head Then Return
+        t.WrittenOfGLAcno = head
+        Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' A write-off of 40000 of the loan's principal, the rest re-planned in 6 instalments of 10000.
+    Private Shared Function WriteOff(ByVal loan As Double) As bTrnWrittenOff
+        Dim wo As New bTrnWrittenOff With {.TrnDate = WorkingDate, .BranchCode = LoanJobTests.Br, .AcNo = loan, .Amount = 40000D,
+            .Principle = 40000D, .NewNoOfInstalment = 6, .NewInstAmt = 10000D, .Particulars = "NPA WRITE OFF", .OperatorID = 1,
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 40000D}
+        Assert.True(wo.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Return wo
+    End Function
 
     ' A term loan of 100000 in 12 monthly instalments whose first fell due the given days before the
     ' working date, passed with its limit and paid out to the SB account by transfer.
