@@ -341,7 +341,7 @@ Public Class bGuaranteeCtrl
                     'Move to rs
                     rsMain = New DataTable
                     GetRecord("", 3)
-                    rsMain.Rows.Add(rsMain)
+                    rsMain.Rows.Add(rsMain.NewRow())
                     ' New records start with status 1, which the comments below call visible on
                     ' screen.
                     Status = 1
