@@ -538,3 +538,28 @@ IF OBJECT_ID('IBC') IS NULL CREATE TABLE IBC (
   PRIMARY KEY (branchcode, ibctype, ibcnumber, ibcyear)
 )
 GO
+
+-- Bank guarantee types (bGuaranteeCtrl: margin range, liability/asset/margin heads, commission patterns;
+-- Status 1 in use, 2 awaiting passing, 9 deleted).
+CREATE TABLE GuaranteeCtrl (
+  GuaranteeType varchar(10) NOT NULL,
+  Description varchar(100),
+  MinMarginPct money,
+  MaxMarginPct money,
+  LiabilityAcNo numeric(18,0),
+  AssetAcNo numeric(18,0),
+  MarginAcNo numeric(18,0),
+  CommPatternNo varchar(10),
+  CommSubPatternNo varchar(10),
+  ChargesPatternNo varchar(10),
+  ChargesSubPatternNo varchar(10),
+  ExchangePatternNo varchar(10),
+  ExchangeSubPatternNo varchar(10),
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  CurrencyCode varchar(10),
+  AppropGLAcNo numeric(18,0),
+  PRIMARY KEY (GuaranteeType)
+)
+GO

@@ -17,6 +17,9 @@ Public Class BillsJobTests
     Private Const BillsHead As Double = 9999001002202
     Private Const LcAssetHead As Double = 9999001002203
     Private Const LcLiabilityHead As Double = 9999001002204
+    Private Const BgLiabilityHead As Double = 9999001002205
+    Private Const BgAssetHead As Double = 9999001002206
+    Private Const BgMarginHead As Double = 9999001002207
 
     <Fact>
     Public Sub BillsLimitsAreSetUnderABillsControl()
@@ -203,5 +206,38 @@ Public Class BillsJobTests
             Assert.Equal(1, CInt(r("authorised")))
         Next
     End Sub
+
+    <Fact>
+    Public Sub ABankGuaranteeTypeIsSetUp()
+        Client.Run(AddressOf GuaranteeScenario)
+    End Sub
+
+    ' A guarantee type with its 10-25% margin and its liability, asset and margin heads, entered once;
+    ' entering the same type again is refused with the code's own message.
+    Private Shared Sub GuaranteeScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
+        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
+        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
+        Dim ctrl As New bGuaranteeCtrl
+        If Not ctrl.GetRecord("J22") Then
+            ctrl = NewGuaranteeType()
+            Assert.True(ctrl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(ctrl.GetRecord("J22"))
+        End If
+        Assert.Equal(BgMarginHead, ctrl.MarginAcNo)
+        Assert.Equal(10D, ctrl.MinMarginPct)
+        Assert.Equal(1, CInt(ctrl.Status))
+
+        Dim again As bGuaranteeCtrl = NewGuaranteeType()
+        Assert.False(again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0712") & "|", again.ErrorStr)
+    End Sub
+
+    Private Shared Function NewGuaranteeType() As bGuaranteeCtrl
+        Return New bGuaranteeCtrl With {.GuaranteeType = "J22", .Description = "J22 PERFORMANCE GUARANTEE", .MinMarginPct = 10D,
+            .MaxMarginPct = 25D, .LiabilityAcNo = BgLiabilityHead, .AssetAcNo = BgAssetHead, .MarginAcNo = BgMarginHead,
+            .CurrencyCode = "INR", .Operator_Renamed = 1}
+    End Function
 
 End Class
