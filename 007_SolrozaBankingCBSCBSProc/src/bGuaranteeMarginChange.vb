@@ -303,7 +303,7 @@ Public Class bGuaranteeMarginChange
     ''' </summary>
     Public Function GetRecord(ByVal pAuto As Double) As Boolean
         Dim objData As New dGuaranteeMarginChange
-        Dim MsgString As String
+        Dim MsgString As String = ""
         Try
             GetRecord = False 'Default Value
             rsMain = objData.GetRecord(CLng(pAuto), MsgString)
@@ -326,7 +326,7 @@ Public Class bGuaranteeMarginChange
     ''' </summary>
     Public Function GetRecord(ByVal pAcno As Double, ByVal pGntNo As Integer) As Boolean
         Dim objData As New dGuaranteeMarginChange
-        Dim MsgString As String
+        Dim MsgString As String = ""
         Try
             GetRecord = False 'Default Value
             rsMain = objData.GetRecord(pAcno, pGntNo, MsgString)
