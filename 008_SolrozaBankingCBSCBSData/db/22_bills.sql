@@ -563,3 +563,50 @@ CREATE TABLE GuaranteeCtrl (
   PRIMARY KEY (GuaranteeType)
 )
 GO
+
+-- A customer's guarantee limit (bGuaranteeLimit; UsedLimit raised by each guarantee passed).
+CREATE TABLE GuaranteeLimit (
+  BranchCode int, Acno numeric(18,0) NOT NULL, LimitNo smallint NOT NULL, GuaranteeLineNo smallint, AllowFavourChange smallint,
+  Favouring varchar(200), Details varchar(500), Limit money, UsedLimit money, LimitSanctionDate datetime, LimitExpiryDate datetime,
+  TotalGntIssued smallint, SanctionedBy smallint, LimitNature smallint, SecurityLine smallint, CounterGntBy varchar(200),
+  CounterGntDetails varchar(500), GivenBy smallint, Status smallint, Authorised smallint, Operator int, Supervisor int,
+  SharedWithLc smallint, LCLimitAmt money, LCUsedLimitAmt money,
+  PRIMARY KEY (Acno, LimitNo)
+)
+GO
+
+-- Bank guarantees issued (bGuaranteeIssue; GuaranteeNo from RunningNumbers GUARANTEENO (starting data), VoucherType = the
+-- GuaranteeCtrl type; Status as eGuaranteeStatus, with the authorised flag of each step).
+CREATE TABLE GuaranteeIssue (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int, Acno numeric(18,0), GuaranteeNo int, IssueDate datetime, Amount money, Favouring varchar(200), Address varchar(500),
+  Details varchar(500), GuaranteeType smallint, LimitNo smallint, CommPattern smallint, Commission money, OtherCharges money,
+  SigningAuthority int, VoucherType varchar(10), RefNo varchar(50), GrntPeriodMM smallint, GrntPeriodDD smallint,
+  EffectiveDate datetime, ExpiryDate datetime, ClaimPeriodMM smallint, ClaimPeriodDD smallint, ClaimExpiryDate datetime,
+  Remarks varchar(500), SecurityRemarks varchar(500), Authorised smallint, Operator int, Supervisor int, GivenByOtherBank smallint,
+  OtherBankName varchar(200), OtherBankAcNo varchar(50), OtherBankGntNo varchar(50), OtherBankIssueDate datetime,
+  OtherBankRemarks varchar(500), Status smallint, CancelDate datetime, CancelReason varchar(500), CancelCharges money,
+  CancelAuthorised smallint, CancelOperator int, CancelSupervisor int, RevokeDate datetime, RevokeReason varchar(500),
+  RevokeAuthorised smallint, RevokeOperator int, RevokeSupervisor int, RetireDate datetime, RetireReason varchar(500),
+  PaymentBy varchar(200), PaymentGivenTo varchar(200), InstrumentNo varchar(50), InstrumentDate datetime, InstrumentAmount money,
+  InstFavouring varchar(200), RetireAuthorised smallint, RetireOperator int, RetireSupervisor int, ClaimRefNo varchar(50),
+  ClaimDate datetime, ClaimAmount money, AppraisalDate datetime, AppraisalBy varchar(200), PassedAmount money, PassedBy int,
+  PassDate datetime, ClaimRemtBy varchar(200), ClaimInstNo varchar(50), ClaimInstDate datetime, InvokeReason varchar(500),
+  InvokeAuthorised smallint, InvokeOperator int, InvokeSupervisor int, ExtendAuthorised smallint, ExtendOpr int, ExtendSpr int,
+  EntryNode int, MarginPct money, FDAcno numeric(18,0), IsNewFD smallint, ExtPrdMM smallint, ExtPrdDD smallint,
+  ExtClPrdMM smallint, ExtClPrdDD smallint, ExtendedOnDate datetime, DocPrinted smallint, AppropAmt money, LastAppropDate datetime,
+  ReferenceAcNo numeric(18,0), FurtherIdent varchar(200), ApplicableRules smallint, OtherDescr varchar(500),
+  SenderToReceeiver varchar(500), Amendmentdetails varchar(500), ForeignInland smallint, MarginAmt money,
+  PRIMARY KEY (AutoNo)
+)
+GO
+
+-- Margin kept on a guarantee, each change a row (bGuaranteeMarginChange; the issue's row passed with it).
+CREATE TABLE GuaranteeMarginChange (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int, Acno numeric(18,0), GuaranteeNo int, Amount money, TrnDate datetime, OldMargin real, OldMarAmount money,
+  NewMargin real, NewMarAmount money, RefAcNo varchar(20), Authorised smallint, Status smallint, Operator int,
+  EntryDateTime datetime, Supervisor int, SupervisorDateTime datetime, EntryNode int, AuthoNode int, AdditionalChargesAmt money,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -232,6 +232,38 @@ Public Class BillsJobTests
         Dim again As bGuaranteeCtrl = NewGuaranteeType()
         Assert.False(again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0712") & "|", again.ErrorStr)
+
+        ' A contractor with 20000 in his SB account, a credit line and a guarantee limit of 200000 on it, passed.
+        CreatePostingProcedures()
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        Dim sb As Double = OpenAccountAt(Br, "J22 CONTRACTOR")
+        TransferAt(Br, IncomeHead, sb, 20000D, "J22 MARGIN MONEY")
+        Dim custNo As Integer = New bAccounts().gCustomerID(sb)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
+            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = sb, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Assert.True(New bGuaranteeLimit().Pass(sb, 1, 2))
+
+        ' A guarantee of 100000 for 6 months with 10% margin from the SB account, entered and passed: the
+        ' limit is used, the margin of 10000 recorded and the contra pair posted (Dr asset, Cr liability).
+        Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = sb, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bg.ErrorStr)
+        Dim passIssue As New bGuaranteeIssue
+        Assert.True(passIssue.PassIssue(sb, bg.GuaranteeNo, 2, 3), passIssue.ErrorStr)
+        Assert.True(limit.GetRecord(sb, 1))
+        Assert.Equal(100000D, limit.usedlimit)
+        Assert.Equal(10000D, CDec(Rows("select newmaramount from guaranteemarginchange where acno = " & sb).Rows(0)(0)))
+        Dim contra As DataTable = Rows("select acno, amount from dailytransactions where particulars = ' Contra for BG Issue Against " & sb & "' order by crdr desc")
+        Assert.Equal(2, contra.Rows.Count)
+        Assert.Equal(BgAssetHead, CDbl(contra.Rows(0)("acno")))
+        Assert.Equal(BgLiabilityHead, CDbl(contra.Rows(1)("acno")))
     End Sub
 
     Private Shared Function NewGuaranteeType() As bGuaranteeCtrl
