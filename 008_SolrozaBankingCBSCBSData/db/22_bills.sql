@@ -610,3 +610,13 @@ CREATE TABLE GuaranteeMarginChange (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- A guarantee as it stood before an extension (bGuaranteeExtendHistory; Auto from GetNextAutoNo,
+-- ValidInd 0 waiting, 1 passed, 9 rejected).
+CREATE TABLE GuaranteeExtendHistory (
+  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), GuaranteeNo int, ExtPrdMM smallint, ExtPrdDD smallint,
+  ExtClPrdMM smallint, ExtClPrdDD smallint, Operator int, Status smallint, ExtendOpr int, FDAcno numeric(18,0),
+  CommPattern smallint, ValidInd smallint, ExtendDate datetime, AuthoDate datetime, AuthoSpr int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -264,6 +264,17 @@ Public Class BillsJobTests
         Assert.Equal(2, contra.Rows.Count)
         Assert.Equal(BgAssetHead, CDbl(contra.Rows(0)("acno")))
         Assert.Equal(BgLiabilityHead, CDbl(contra.Rows(1)("acno")))
+
+        ' Extended by 3 months (entered on the expiring guarantee, passed by a second user): the expiry moves on.
+        Dim ext As New bGuaranteeIssue
+        Assert.True(ext.GetRecord(sb, bg.GuaranteeNo))
+        ext.Status = EnumClass.eGuaranteeStatus.eExpired : ext.ExtPrdMM = 3 : ext.ExtendOpr = 1
+        Assert.True(ext.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), ext.ErrorStr)
+        Dim passExt As New bGuaranteeIssue
+        Assert.True(passExt.PassExtend(sb, bg.GuaranteeNo, 2), passExt.ErrorStr)
+        Assert.True(ext.GetRecord(sb, bg.GuaranteeNo))
+        Assert.Equal(WorkingDate.AddMonths(9), CDate(ext.ExpiryDate))
+        Assert.Equal(1S, ext.ExtendAuthorised)
     End Sub
 
     Private Shared Function NewGuaranteeType() As bGuaranteeCtrl
