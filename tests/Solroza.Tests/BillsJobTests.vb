@@ -9,7 +9,8 @@ Imports Solroza.Banking.CBS.Enums
 ' (J24's type 24: the LC code takes accounts of base types 3, 4 and 6) and passed: its contra entries
 ' go to the currency's LC heads. Two outward bills lodged under the control's branch numbering and
 ' verified (a bill without a lorry receipt is refused); two inward bills booked under an inward (IBC)
-' control (one without the sending party is refused).
+' control (one without the sending party is refused). A bank guarantee of 100000 with 10% margin issued
+' under a guarantee limit, extended by 3 months and closed, each step passed by a second user.
 Public Class BillsJobTests
 
     Private Const Br As Integer = 1022
@@ -208,12 +209,13 @@ Public Class BillsJobTests
     End Sub
 
     <Fact>
-    Public Sub ABankGuaranteeTypeIsSetUp()
+    Public Sub ABankGuaranteeIsIssuedWithMarginExtendedAndClosed()
         Client.Run(AddressOf GuaranteeScenario)
     End Sub
 
     ' A guarantee type with its 10-25% margin and its liability, asset and margin heads, entered once;
-    ' entering the same type again is refused with the code's own message.
+    ' entering the same type again is refused with the code's own message. A guarantee of that type
+    ' issued, extended and closed.
     Private Shared Sub GuaranteeScenario()
         FourDigitBranch(Br, "J22 BRANCH")
         OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
@@ -233,48 +235,67 @@ Public Class BillsJobTests
         Assert.False(again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0712") & "|", again.ErrorStr)
 
-        ' A contractor with 20000 in his SB account, a credit line and a guarantee limit of 200000 on it, passed.
+        ' A contractor's guarantee account with a credit line and a guarantee limit of 200000 on it, passed;
+        ' the margin comes from an SB account holding 20000.
         CreatePostingProcedures()
         OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
         Dim sb As Double = OpenAccountAt(Br, "J22 CONTRACTOR")
         TransferAt(Br, IncomeHead, sb, 20000D, "J22 MARGIN MONEY")
-        Dim custNo As Integer = New bAccounts().gCustomerID(sb)
+        Dim bgAc As Double = OpenAccountAt(Br, "J22 CONTRACTOR BG")
+        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
         Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
             .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
         Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
         Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
-        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = sb, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
             .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
         Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
-        Assert.True(New bGuaranteeLimit().Pass(sb, 1, 2))
+        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
 
         ' A guarantee of 100000 for 6 months with 10% margin from the SB account, entered and passed: the
         ' limit is used, the margin of 10000 recorded and the contra pair posted (Dr asset, Cr liability).
-        Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = sb, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
+        Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
             .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
             .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
             .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
         Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bg.ErrorStr)
         Dim passIssue As New bGuaranteeIssue
-        Assert.True(passIssue.PassIssue(sb, bg.GuaranteeNo, 2, 3), passIssue.ErrorStr)
-        Assert.True(limit.GetRecord(sb, 1))
+        Assert.True(passIssue.PassIssue(bgAc, bg.GuaranteeNo, 2, 3), passIssue.ErrorStr)
+        Assert.True(limit.GetRecord(bgAc, 1))
         Assert.Equal(100000D, limit.usedlimit)
-        Assert.Equal(10000D, CDec(Rows("select newmaramount from guaranteemarginchange where acno = " & sb).Rows(0)(0)))
-        Dim contra As DataTable = Rows("select acno, amount from dailytransactions where particulars = ' Contra for BG Issue Against " & sb & "' order by crdr desc")
+        Assert.Equal(10000D, CDec(Rows("select newmaramount from guaranteemarginchange where acno = " & bgAc).Rows(0)(0)))
+        Dim contra As DataTable = Rows("select acno, amount from dailytransactions where particulars = ' Contra for BG Issue Against " & bgAc & "' order by crdr desc")
         Assert.Equal(2, contra.Rows.Count)
         Assert.Equal(BgAssetHead, CDbl(contra.Rows(0)("acno")))
         Assert.Equal(BgLiabilityHead, CDbl(contra.Rows(1)("acno")))
 
         ' Extended by 3 months (entered on the expiring guarantee, passed by a second user): the expiry moves on.
         Dim ext As New bGuaranteeIssue
-        Assert.True(ext.GetRecord(sb, bg.GuaranteeNo))
+        Assert.True(ext.GetRecord(bgAc, bg.GuaranteeNo))
         ext.Status = EnumClass.eGuaranteeStatus.eExpired : ext.ExtPrdMM = 3 : ext.ExtendOpr = 1
         Assert.True(ext.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), ext.ErrorStr)
         Dim passExt As New bGuaranteeIssue
-        Assert.True(passExt.PassExtend(sb, bg.GuaranteeNo, 2), passExt.ErrorStr)
-        Assert.True(ext.GetRecord(sb, bg.GuaranteeNo))
+        Assert.True(passExt.PassExtend(bgAc, bg.GuaranteeNo, 2), passExt.ErrorStr)
+        Assert.True(ext.GetRecord(bgAc, bg.GuaranteeNo))
         Assert.Equal(WorkingDate.AddMonths(9), CDate(ext.ExpiryDate))
         Assert.Equal(1S, ext.ExtendAuthorised)
+
+        ' Closed (retired) and passed: the limit is freed, the contra pair reversed (entered for passing) and the
+        ' guarantee account closed.
+        ext.Status = EnumClass.eGuaranteeStatus.Retired : ext.RetireDate = WorkingDate : ext.RetireReason = "WORK COMPLETED" : ext.RetireOperator = 1
+        Assert.True(ext.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), ext.ErrorStr)
+        Dim close As New bGuaranteeIssue
+        Assert.True(close.PassRetire(bgAc, bg.GuaranteeNo, 2), close.ErrorStr)
+        Assert.True(ext.GetRecord(bgAc, bg.GuaranteeNo))
+        Assert.Equal(1S, ext.RetireAuthorised)
+        Assert.True(limit.GetRecord(bgAc, 1))
+        Assert.Equal(0D, limit.usedlimit)
+        Dim back As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars = ' Contra for BG Expire Against " & bgAc & "' order by crdr")
+        Assert.Equal(2, back.Rows.Count)
+        Assert.Equal(BgLiabilityHead, CDbl(back.Rows(1)("acno")))
+        Dim closed As New bAccounts
+        Assert.True(closed.GetRecord(bgAc))
+        Assert.Equal(EnumClass.AccountStatusEnum.Cancelled, closed.Status)
     End Sub
 
     Private Shared Function NewGuaranteeType() As bGuaranteeCtrl
