@@ -233,11 +233,11 @@ Partial Public Class bStandingInstruction
             trandate = FetchWorkingDate(Me.BranchCode)
 
             ' A new record, or one saved without loading first, is loaded by Code here. It then
-            ' gets the branch working date as SIdate and starts unauthorised.
+            ' gets the branch working date as SIdate and starts unauthorised (1; a passed SI is 0).
             If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Me.Code)
                 Me.SIdate = trandate
-                Me.Authorised = AuthorisedEnum.UnAuthorised
+                Me.Authorised = 1
 
             End If
 
@@ -306,7 +306,7 @@ Partial Public Class bStandingInstruction
             If Me.rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(Me.Code)
                 Me.SIdate = trandate
-                Me.Authorised = AuthorisedEnum.UnAuthorised
+                Me.Authorised = 1
 
             End If
 

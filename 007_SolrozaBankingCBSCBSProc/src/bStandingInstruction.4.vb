@@ -602,7 +602,7 @@ Partial Public Class bStandingInstruction : Inherits BusinessCommon
 
                 ' These are set before the modify save so that the saved row is marked passed
                 ' under the batch supervisor.
-                Authorised = AuthorisedEnum.Authorised
+                Authorised = 0
                 Supervisor = BatchSupervisor
                 ' blnPass is True only during this save and is lowered straight after it.
                 blnPass = True
