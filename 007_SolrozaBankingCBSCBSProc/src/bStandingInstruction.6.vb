@@ -242,7 +242,7 @@ Partial Public Class bStandingInstruction
                                         '   Get the Deposit Number
 
                                         If objDailyTransactions.Accounts.GetRecord(oRow("CreditAcno"), oRow("DepositNumber"), 0, 0, True, True) Then
-                                            If Crbase = EnumClass.BaseTypeEnum.LoanAccounts And objDailyTransactions.Accounts.LoanDetails.Principle = 0 Then
+                                            If Crbase = EnumClass.BaseTypeEnum.LoanAccounts AndAlso objDailyTransactions.Accounts.LoanDetails.Principle = 0 Then
                                                 msgSB.Append("Credit Account " & objDailyTransactions.Accounts.AcNo & " - Loan is not yet disbursed for this A/c")
                                                 GoTo EndLoop
                                             End If
