@@ -89,3 +89,34 @@ CREATE TABLE FundsSweeping (
   PRIMARY KEY (Auto)
 )
 GO
+-- Alert settings per account type and currency, and per account (dCustomerAlerts reads them when an
+-- instruction is not executed; dAccountType saves the type's rows); the alerts area may need them too.
+IF OBJECT_ID('AcTypeAlertParameters') IS NULL
+CREATE TABLE AcTypeAlertParameters (
+  AcType int NOT NULL,
+  CurrencyCode varchar(3) NOT NULL,
+  AlertCode smallint NOT NULL,
+  IsLive smallint,
+  TrnAmount money,
+  MarginDays int,
+  LastExecutedUpto datetime,
+  VIPOnly smallint,
+  MinBalance money,
+  EmailAlert smallint,
+  PRIMARY KEY (AcType, CurrencyCode, AlertCode)
+)
+GO
+IF OBJECT_ID('AccountAlertParameters') IS NULL
+CREATE TABLE AccountAlertParameters (
+  AcNo numeric(18,0) NOT NULL,
+  AlertCode smallint NOT NULL,
+  IsLive smallint,
+  TrnAmount money,
+  MarginDays int,
+  LastExecutedUpto datetime,
+  VIPOnly smallint,
+  MinBalance money,
+  EmailAlert smallint,
+  PRIMARY KEY (AcNo, AlertCode)
+)
+GO

@@ -123,10 +123,11 @@ Public Class DailyDepositJobTests
         Assert.Equal(149500D, back.AvailableDeposit)
     End Sub
 
-    Friend Shared Function NewCustomer(ByVal name As String) As Integer
+    Friend Shared Function NewCustomer(ByVal name As String, Optional ByVal email As String = "") As Integer
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+            .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1,
+            .EmailID = email, .EmailAllowed = If(email = "", 0S, 1S)}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Return no

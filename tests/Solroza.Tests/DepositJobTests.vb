@@ -13,7 +13,7 @@ Public Class DepositJobTests
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const Pattern As Short = 16
     Private Const Br As Integer = DailyDepositJobTests.Br
-    Private Const FundsHead As Double = 9999001001601
+    Friend Const FundsHead As Double = 9999001001601
 
     <Fact>
     Public Sub AnFDRatePatternGivesTheRateOfItsSlab()

@@ -5,8 +5,9 @@ Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
 
 ' J15 standing instructions and sweeps, run as the client runs them on the SQL Server stand-in with the
 ' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
-' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered
-' and passed by the checker (their execution waits on placeholder enum values: see the report); a sweep
+' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered,
+' passed by the checker and executed for their due date (bStandingInstruction.siExecute): from an SB account
+' with 1000 the 100 is posted, from one without funds an alert is logged; both move on a month; a sweep
 ' from one SB account into another entered and passed; an SB account's flexi link to an FD account activated.
 Public Class StandingInstructionJobTests
 
@@ -20,14 +21,18 @@ Public Class StandingInstructionJobTests
 
     Private Shared Sub InstructionScenario()
         DailyDepositJobTests.OpenBranch()
-        Dim cust As Integer = DailyDepositJobTests.NewCustomer("LATA NAIR")
+        OpenHead(DepositJobTests.FundsHead, "J16 FD FUNDS", Br)
+        AlertOnSINotExecuted()
+        Dim cust As Integer = DailyDepositJobTests.NewCustomer("LATA NAIR", "lata@example.com")
         ' An instruction without its expiry date is refused by the code's check.
         Dim bad As SI = NewSI(DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), OpenRD(cust))
         bad.ExpiryDate = Nothing
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1344") & "|", bad.ErrorStr)
-        For i As Integer = 1 To 2
-            Dim si As SI = NewSI(DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), OpenRD(cust))
+        For Each funds As Decimal In {1000D, 0D}
+            Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), rd As Double = OpenRD(cust)
+            If funds > 0 Then GovernmentJobTests.Transfer(Br, DepositJobTests.FundsHead, sb, funds, "J15 FUNDS")
+            Dim si As SI = NewSI(sb, rd)
             Assert.True(si.IsValid(), si.ErrorStr)
             Assert.True(si.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim code As Integer = si.Code
@@ -36,10 +41,35 @@ Public Class StandingInstructionJobTests
             Assert.True(pass.Pass(Br, EnumClass.AuthoIDEnum.StandingInstructionAdd), pass.ErrorStr)
             Dim back As New SI
             Assert.True(back.GetRecord(code))
-            Assert.Equal(1S, back.Authorised)
+            Assert.Equal(0S, back.Authorised)
             Assert.Equal(100D, back.Amount)
             Assert.Equal(WorkingDate, CDate(back.NextMaturityDate))
+            ' Executed for its due date: 100 moves from SB to the RD; without funds it is logged as not executed.
+            Assert.True(New SI().siExecute(Br, code, 3, Checker()))
+            Assert.True(back.GetRecord(code))
+            Assert.Equal(WorkingDate.AddMonths(1), CDate(back.NextMaturityDate))
+            Dim alerts As DataTable = New dAlerts().GetRecord(0, "select * from alerts where acno=" & sb)
+            If funds > 0 Then
+                Assert.Equal(funds - 100D, Balance(sb))
+                Assert.Equal(WorkingDate, CDate(back.LastExecutedOn))
+                Assert.Equal(0, alerts.Rows.Count)
+            Else
+                Assert.Equal(0D, Balance(sb))
+                Assert.Equal("SI Not Executed For A/c " & sb & " SI Code " & code & " Reason Balance short 100.00 in A/c " & sb & ".Balance less than SI Amount. ",
+                             alerts.Rows(0)("Message"))
+            End If
         Next
+    End Sub
+
+    ' The SB type's alert when an instruction is not executed, by e-mail (the account type's alert parameters); set once.
+    Private Shared Sub AlertOnSINotExecuted()
+        Dim t As New dAccountType
+        Dim para As DataTable = t.GetAcTypeAlertParameters(10, "INR")
+        If para.Select("AlertCode=" & EnumClass.AlertType.ScheduleInstructionnotExecuted).Length > 0 Then Return
+        Dim r As DataRow = para.NewRow()
+        r("AcType") = 10 : r("CurrencyCode") = "INR" : r("AlertCode") = EnumClass.AlertType.ScheduleInstructionnotExecuted : r("IsLive") = 1 : r("EmailAlert") = 1
+        para.Rows.Add(r)
+        Assert.True(t.SaveAcTypeAlertParameters(para))
     End Sub
 
     <Fact>
