@@ -998,8 +998,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum BaseTypeEnum
-        Deposit
-        OtherAccount
+        Deposit = 6
+        OtherAccount = 1
         ClearingBillsBase
         ClearingBillsForward
         OutStationBillsBase
