@@ -263,13 +263,14 @@ Partial Public Class bDailyTransactions
 
 			' Only status 0 entries are posted. UpdateAutho and ImmediateAuthorise take the
 			' authorised path, as do the entries an account closing's pass inserts already
-			' authorised (AccountClosing) and those a standing instruction's execution inserts
-			' already authorised (SI), and Modify takes the unauthorised path. Any other case
-			' returns True unchanged.
+			' authorised (AccountClosing) and those a standing instruction's execution (SI) and the
+			' FD interest provision (ForFDInterestProvision) insert already authorised, and Modify
+			' takes the unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
 				Or TrnProcessType = TransProcessEnum.AccountClosing _
-				Or TrnProcessType = TransProcessEnum.SI) And mvarStatus = 0 Then
+				Or TrnProcessType = TransProcessEnum.SI _
+				Or TrnProcessType = TransProcessEnum.ForFDInterestProvision) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()
