@@ -7,13 +7,15 @@ Imports Solroza.Banking.CBS.Enums
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
-' at the deposit branch, two FDs opened from SB by transfer and the older one's premature closure values.
+' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
+' and the older one's premature closure values.
 Public Class DepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
     Private Const Pattern As Short = 16
     Private Const Br As Integer = DailyDepositJobTests.Br
     Friend Const FundsHead As Double = 9999001001601
+    Private Const PayableHead As Double = 9999001001602
 
     <Fact>
     Public Sub AnFDRatePatternGivesTheRateOfItsSlab()
@@ -162,6 +164,19 @@ Public Class DepositJobTests
             Assert.Equal(d.Amount, back.DepositAmount)
             fds.Add(fd)
         Next
+        ' The month-end provision (30-Nov) of the FD interest run: the older FD's interest from its deposit
+        ' date as the code computes it (the newer one is not yet due), the branch's total to the payable head.
+        OpenHead(PayableHead, "J16 FD INTEREST PAYABLE", Br)
+        OpenHead(PayableHead + 1, "J16 FD INTEREST PAID", Br)
+        Dim provided As New Dictionary(Of Double, Decimal)
+        Dim run As New bFDInterest With {.IsForProvision = True, .PartyEffect = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Br,
+            .ToBranchCode = Br, .IntDate = #11/30/2026#, .WorkingDate = WorkingDate, .Operator_Renamed = 1}
+        AddHandler run.ApplProvAcAmount, Sub(ac As Double, k As Short, dep As Short, amt As Decimal) provided(ac) = amt
+        Dim payable As Decimal = Balance(PayableHead, True)
+        run.CalculateInt()
+        Assert.Equal(207D, provided(fds(1)))
+        Assert.False(provided.ContainsKey(fds(0)))
+        Assert.Equal(payable + provided.Values.Sum(), Balance(PayableHead, True))
         Dim early As New bDepositMaster
         Assert.True(early.GetRecord(fds(1), 1))
         Assert.True(early.IsPreMature)
