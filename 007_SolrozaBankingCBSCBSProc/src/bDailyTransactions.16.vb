@@ -263,15 +263,18 @@ Partial Public Class bDailyTransactions
 
 			' Only status 0 entries are posted. UpdateAutho and ImmediateAuthorise take the
 			' authorised path, as do the entries an account closing's pass inserts already
-			' authorised (AccountClosing), the system vouchers bFriTrans inserts already authorised
-			' (ReverseCreditAfterMaturity), the two legs of an account type transfer
-			' (PouchedTransaction) and, when inserted authorised, the interest application's
-			' (TDIntApplication), a transfer's contra leg (TransferVoucher) and the system's other
-			' entries (OtherTransactions: the year end's PL init legs); Modify takes the
-			' unauthorised path. Any other case returns True unchanged.
+			' authorised (AccountClosing), those a standing instruction's execution (SI) and the FD
+			' interest provision (ForFDInterestProvision) insert already authorised, the system
+			' vouchers bFriTrans inserts already authorised (ReverseCreditAfterMaturity), the two legs
+			' of an account type transfer (PouchedTransaction) and, when inserted authorised, the
+			' interest application's (TDIntApplication), a transfer's contra leg (TransferVoucher) and
+			' the system's other entries (OtherTransactions: the year end's PL init legs); Modify takes
+			' the unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
 				Or TrnProcessType = TransProcessEnum.AccountClosing _
+				Or TrnProcessType = TransProcessEnum.SI _
+				Or TrnProcessType = TransProcessEnum.ForFDInterestProvision _
 				Or TrnProcessType = TransProcessEnum.ReverseCreditAfterMaturity _
 				Or TrnProcessType = TransProcessEnum.PouchedTransaction _
 				Or ((TrnProcessType = TransProcessEnum.TDIntApplication Or TrnProcessType = TransProcessEnum.TransferVoucher _
