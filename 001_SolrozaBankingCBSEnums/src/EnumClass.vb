@@ -5398,8 +5398,8 @@ Public Class EnumClass
         vtCommemoCustIsuueHoLost
         ServiceLogVch
         VT_COMMEMORATIVE_ISSUE_RETURN_HO
-        VchrDailyDeposit
-        DailyCommCredit
+        VchrDailyDeposit = 91
+        DailyCommCredit = 1105
         VchrDailyDepCommSecAcnoCr
         ReceiptVoucher
         UncalledTransaction
