@@ -4666,8 +4666,8 @@ Public Class EnumClass
         tnMisc
         DebitWithdraw
         CreditDeposit
-        AgentCredit
-        ThirdPartyCredit
+        AgentCredit = 4
+        ThirdPartyCredit = 39
         TrnNatureTransferCredit
         Both
         TransferContra
