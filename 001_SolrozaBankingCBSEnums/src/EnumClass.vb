@@ -4847,8 +4847,8 @@ Public Class EnumClass
         ARSInwardCHQReturn
         Cr_Return
         GeneralTransaction
-        InterBranch
-        Other
+        InterBranch = 15
+        Other = 65
         ttInterestPayment
         CBINT
         JVTFR
