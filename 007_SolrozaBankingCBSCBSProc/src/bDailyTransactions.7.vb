@@ -365,7 +365,7 @@ Partial Public Class bDailyTransactions
                     VoucherTypesEnum.Term_Deposit_Cash_Withdrawal, VoucherTypesEnum.Term_Deposit_Interest_Payment_With_TDS, VoucherTypesEnum.Term_Deposit_Interest_Payment, VoucherTypesEnum.Certificate_Of_Deposit_Premature_Withdrawal_with_tds, VoucherTypesEnum.Term_Deposit_Premature_Transfer_to_SB, VoucherTypesEnum.Cumulative_DPT_Interest_Accrued
                     Case VoucherTypesEnum.Term_Deposit_Interest_Provision
                     Case VoucherTypesEnum.Term_Deposit_Transfer_Deposit
-                    Case VoucherTypesEnum.Term_Deposit_Maturity_Transfer
+                    Case VoucherTypesEnum.Term_Deposit_Maturity_Transfer, VoucherTypesEnum.VchrDailyDeposit
                     Case VoucherTypesEnum.InterestPayment
                         ' This reads the public Accounts field, not myAccount. The interest
                         ' distribution is checked only when interest payment is enabled, the
