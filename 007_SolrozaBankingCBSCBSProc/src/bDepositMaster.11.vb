@@ -598,15 +598,15 @@ EIX:
 
             Select Case intFunctionRateType
 
-                Case EnumClass.ChgCalFunction.TransactionCharge
+                Case EnumClass.ChgCalFunction.AverageLive
 
                     GetRDPenalCharges = objChrCalc.TrnChgForAmtnBT(Acno, lintChgBranch, strPenalPattern, 53, lintVValue, lintTrnDays _
                                                             , objWorkingDate, dblRate)
-                Case EnumClass.ChgCalFunction.AccountTypeCharge
+                Case EnumClass.ChgCalFunction.AverageStat
 
                     GetRDPenalCharges = objChrCalc.TrnChgForAmtTypeOnly(pAcNo, lintChgBranch, strPenalPattern, 53, lintTrnDays _
                                                             , objWorkingDate, dblRate)
-                Case EnumClass.ChgCalFunction.BaseTypeCharge
+                Case EnumClass.ChgCalFunction.AnyDrOD
                     GetRDPenalCharges = objChrCalc.TrnChgForBaseTypeOnly(Acno, lintChgBranch, strPenalPattern, 53, lintTrnDays _
                                                             , objWorkingDate, dblRate)
 
