@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' gBranchCode, so branch 1's 10-digit accounts would read as another branch's): the daily deposit
 ' scheme's control entered and passed; an agent with its SB collection account, passed; two daily deposit
 ' accounts mapped to it; the day's collection entered from the agent's list and passed by the checker;
-' the agent's totals read back. The PPF parameters and the master a PPF account's opening makes.
+' the agent's totals read back and the day's vouchers generated. The PPF parameters and the master a PPF
+' account's opening makes. The penalty of late RD instalments.
 Public Class DailyDepositJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -79,12 +80,27 @@ Public Class DailyDepositJobTests
         Dim autos As String = String.Join(",", entered.Select("Acno = " & dd1 & " or Acno = " & dd2).Select(Function(r) CStr(r("Auto"))))
         Assert.True(New bDailyDepositTransaction().PassReject(EnumClass.TransactionPassRejectEnum.Pass, autos, CShort(Checker()), Br))
 
-        ' The agent's totals of the day: the two passed collections (the entry generation that posts them,
-        ' GenerateEntry, waits on placeholder enum values: see the report).
+        ' The agent's totals of the day: the two passed collections.
         Dim fields As String = ""
         Dim totals As DataTable = trn.GetListGroupedByAgentDate(AgentCode, AgentCode, WorkingDate, Br, EnumClass.GetRecordConditionEnum.Only_Authorised, fields)
         Assert.Equal(120D, CDec(totals.Compute("SUM(Amount)", "Acno = " & dd1 & " or Acno = " & dd2)))
         Assert.Equal("J17 AGENT", CStr(totals.Rows(0)("AgentName")))
+
+        ' The day's entries (GenerateEntry), once the collection account holds the day's total: a daily
+        ' deposit voucher (cash credit) on each deposit, its instalment paid there (a deposit's balance
+        ' is its row), and one debiting the day's total to the collection account, all saved passed.
+        CreatePostingProcedures()
+        Dim coll As Double = agent.CollectionAccount
+        GovernmentJobTests.Transfer(Br, CommissionHead, coll, 120D, "J17 FLOAT")
+        Assert.True(trn.GenerateEntry(AgentCode, AgentCode, WorkingDate, Br, True), trn.ErrorStr)
+        Dim vch As DataTable = BranchSetup.Rows("select acno, crdr, amount from dailytransactions where vouchertype = " & CInt(EnumClass.VoucherTypesEnum.VchrDailyDeposit) &
+            " and authorised = 1 and acno in (" & dd1 & ", " & dd2 & ", " & coll & ") order by auto desc")
+        Dim got As String = String.Join(" ", vch.Select().Take(3).Select(Function(r) CDbl(r("acno")) & "/" & CInt(r("crdr")) & "/" & CDec(r("amount")).ToString("0")))
+        Assert.Equal(coll & "/" & CInt(EnumClass.TransactionNatureEnum.AgentCredit) & "/120 " & dd2 & "/1/70 " & dd1 & "/1/50", got)
+        Dim dm As New bDepositMaster
+        Assert.True(dm.GetRecord(dd2, 1))
+        Assert.Equal(70D, dm.DepositAmount)
+        Assert.Equal(1S, CShort(dm.PaidInstallment))
     End Sub
 
     <Fact>
@@ -121,6 +137,71 @@ Public Class DailyDepositJobTests
         Assert.True(back.GetRecord(ppf))
         Assert.Equal(500D, back.CurrentYearDeposit)
         Assert.Equal(149500D, back.AvailableDeposit)
+    End Sub
+
+    <Fact>
+    Public Sub ALateRDInstalmentCarriesThePenaltyOfItsPattern()
+        Client.Run(AddressOf RDPenaltyScenario)
+    End Sub
+
+    ' The RD penal charge (53) on the overdue instalments' amount (sub-pattern 17/1: 10 up to 150, 25
+    ' above), set for RD accounts (type 25) of the branch's grade; two RDs of 100 a month, one and two
+    ' instalments behind since 10 days, read back with the penalty the code computes.
+    Private Shared Sub RDPenaltyScenario()
+        OpenBranch()
+        RDPenalCharge()
+        For Each late In {New With {.Behind = 1S, .Penalty = 10D}, New With {.Behind = 2S, .Penalty = 25D}}
+            Dim rd As Double = OpenAccount(NewCustomer("ASHA NAIR"), "ASHA NAIR", 25)
+            Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = rd, .Scheme = 25, .DepositDate = WorkingDate.AddMonths(-3),
+                .DateOfDeposit = WorkingDate.AddMonths(-3), .PeriodMonth = 12, .InstallmentAmount = 100D, .DepositAmount = 100D * (3 - late.Behind),
+                .PaidInstallment = 3S - late.Behind, .DueInstallament = 3S, .InstallmentDueDate = WorkingDate.AddDays(-10), .PenalPattern = 1,
+                .MaturityDate = WorkingDate.AddMonths(9), .Status = EnumClass.AccountStatusEnum.OpenAccount}
+            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim back As New bDepositMaster
+            Assert.True(back.GetRecord(rd, 1))
+            Assert.Equal(late.Penalty, back.LateInstallmentCharges)
+        Next
+    End Sub
+
+    ' Charge 53 passed; sub-pattern 17/1 by the instalment amount (apply amount type 6, base type
+    ' TransAmount) with two flat slabs; the charge set for RD accounts of the branch's grade. Once.
+    Private Shared Sub RDPenalCharge()
+        Const Pattern As String = "17"
+        Dim chg As New bChargesMaster
+        If Not chg.GetRecord(EnumCharges.ChargesEnum.chgRDPenalCharges) Then
+            chg = New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgRDPenalCharges, .Description = "RD LATE INSTALMENT",
+                .IsApplicable = 1, .IsPeriodical = "0", .Operator1 = 1}
+            Assert.True(chg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(New bChargesMaster().PassReject(2, chg.ChargesNo, EnumClass.TransactionPassRejectEnum.Pass))
+        End If
+        If Not New bChargesSubPattern().GetRecord(Pattern, "1") Then
+            Dim sp As New bChargesSubPattern With {.PatternNo = Pattern, .SubPatternNo = "1", .Description = "J17 RD PENALTY",
+                .ApplyAmtType = 6, .BaseType = EnumClass.ChgCalBaseTypeEnum.TransAmount, .Operator1 = 1}
+            Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+            Dim slab As New bChargesSubPatternSlab
+            Dim slabs As DataTable = slab.GetEmptySlab()
+            For Each s In {New With {.From = 0D, .Upto = 150D, .Flat = 10D}, New With {.From = 150.01D, .Upto = 1000000D, .Flat = 25D}}
+                Dim row As DataRow = slabs.NewRow()
+                row("PatternNo") = Pattern : row("SubPatternNo") = "1" : row("EffFrom") = WorkingDate.AddYears(-1) : row("EffTo") = #12/31/2099#
+                row("SlabFrom") = s.From : row("SlabTo") = s.Upto : row("Fixed") = 0 : row("Flat") = s.Flat : row("Free") = 0
+                row("PerUnitCharge") = 0 : row("BlockNo") = 0 : row("BlockCharge") = 0 : row("Percentage") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+                slabs.Rows.Add(row)
+            Next
+            Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+        End If
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim setFor As New bBrGradeAcTypeCharges
+        If setFor.GetRecord(CShort(Val(branch.BranchGrade)), 25, EnumCharges.ChargesEnum.chgRDPenalCharges) Then Return
+        Dim applied As New DataTable
+        For Each c As String In {"ChargesNo", "PatternNo", "Frequency", "PLAcNo", "CurrencyCode"}
+            applied.Columns.Add(c)
+        Next
+        applied.Rows.Add(CInt(EnumCharges.ChargesEnum.chgRDPenalCharges), Pattern, 0, CommissionHead, "INR")
+        setFor.BranchGrade = branch.BranchGrade
+        setFor.AcType = 25
+        setFor.LetAppliedChargesNo(applied)
+        Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
     Friend Shared Function NewCustomer(ByVal name As String) As Integer
