@@ -4666,8 +4666,8 @@ Public Class EnumClass
         tnMisc
         DebitWithdraw
         CreditDeposit
-        AgentCredit
-        ThirdPartyCredit
+        AgentCredit = 4
+        ThirdPartyCredit = 39
         TrnNatureTransferCredit
         Both
         TransferContra
@@ -4847,8 +4847,8 @@ Public Class EnumClass
         ARSInwardCHQReturn
         Cr_Return
         GeneralTransaction
-        InterBranch
-        Other
+        InterBranch = 15
+        Other = 65
         ttInterestPayment
         CBINT
         JVTFR
@@ -5398,8 +5398,8 @@ Public Class EnumClass
         vtCommemoCustIsuueHoLost
         ServiceLogVch
         VT_COMMEMORATIVE_ISSUE_RETURN_HO
-        VchrDailyDeposit
-        DailyCommCredit
+        VchrDailyDeposit = 91
+        DailyCommCredit = 1105
         VchrDailyDepCommSecAcnoCr
         ReceiptVoucher
         UncalledTransaction
