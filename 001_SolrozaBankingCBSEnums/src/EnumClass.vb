@@ -6353,8 +6353,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum enuVoucherType
-        VchInterestCredit
-        VchTermAcDebitInterest
+        VchInterestCredit = 1010
+        VchTermAcDebitInterest = 1
         VchInterestRealisation
     End Enum
 
