@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' two SB accounts credited with 10000 and 25000 from a GL head on 14-Dec-2026, each with its credit
 ' rate of 4% from 1-Oct-2026 (bRateMaster); the interest run's options checked (bIntCalc) and the
 ' credit interest of the quarter to 31-Dec worked out day by day on their balances (bSBCAintCal) and
-' stored on the account (party effect), then applied to each account (bIntApply.ApplyIntForAcNo).
+' stored on the account (party effect), then applied to each account (bIntApply.ApplyIntForAcNo) by an
+' interest-applied voucher (type 1010).
 Public Class InterestJobTests
 
     Private Const FundHead As Double = 1019999001801
@@ -61,6 +62,8 @@ Public Class InterestJobTests
             Assert.Equal(0D, ac.AccountMaster.CrInterest)
             Assert.Equal(QuarterEnd, CDate(ac.AccountMaster.CrInterestApplDate))
             Assert.Equal(paidBefore - a.Applied, Balance(PaidHead))
+            ' The credit is an interest-applied voucher (type 1010, as the savings interest certificate reads it).
+            Assert.Equal(1010, CInt(Rows("select vouchertype from dailytransactions where crdr = 3 and particulars like 'Normal Cr. Int.%' and acno = " & sb).Rows(0)(0)))
         Next
     End Sub
 
