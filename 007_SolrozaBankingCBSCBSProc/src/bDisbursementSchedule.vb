@@ -655,8 +655,9 @@ NoUpdate:
     ''' The amount comes from GetMaxLoanDisbAmtForAllotment, and zero or less returns True with
     ''' no voucher. pDisbMode 1 posts one debit on the loan account, passed in one step. Any
     ''' other mode posts a transfer debit on the loan account, passed in two steps, then the
-    ''' contra credit on pTrfAcNo. True once the vouchers are saved; False when a PassTrn call
-    ''' fails.
+    ''' contra credit on pTrfAcNo. The passed loan debit is recorded on the schedule
+    ''' (ActualAmount/ActualDate), so the amount is not paid out again. True once the vouchers
+    ''' are saved; False when a PassTrn call fails.
     ''' </summary>
     Public Function GenerateDisbVoucher(ByVal pWorkingdate As Date, ByVal pLoanAcNo As Long, ByVal pTrfAcNo As Long, ByVal pDisbMode As Short, _
                        ByVal pOprId As Integer, ByVal pSprId As Integer, ByVal pTerminalId As Integer, ByVal pBranchId As Integer, ByVal PattArrApprChg1 As String, ByVal PattArrApprChg2 As String, ByVal cApprChg As Decimal, ByVal PattArrRiskFundAmt1 As String, ByVal PattArrRiskFundAmt2 As String, ByVal cRiskFundAmt As Decimal, ByVal ServiceTaxInfo As String) As Boolean
@@ -716,6 +717,7 @@ NoUpdate:
                         If Not .PassTrn(pBranchId, myDailyTrn.TrnAuto, AuthoIDEnum.OneStep, False) Then
                             Exit Function
                         End If
+                        myDailyTrn.UpdateDisbursementSchedule()
                         DbTrnObj = Nothing
                     End With
                     GenerateDisbVoucher = True
@@ -777,6 +779,7 @@ NoUpdate:
                                 If Not .PassTrn(pBranchId, myDailyTrn.TrnAuto, AuthoIDEnum.TwoStep, False) Then
                                     Exit Function
                                 End If
+                                myDailyTrn.UpdateDisbursementSchedule()
                                 DbTrnObj = Nothing
                             End With
                         End If
