@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (loan type 50 of base type 5): a borrower with an SB account and a term loan of 100000
 ' sanctioned for 12 monthly instalments (the schedule the code computes read back); the loan passed,
 ' its limit of 100000 entered and passed, its disbursement scheduled and paid out to the SB account by
-' the code's disbursement voucher (transfer) within that drawing power; the first EMI repaid from SB,
+' the code's disbursement voucher (transfer) within that drawing power, recorded on the schedule so a
+' second call pays nothing; the first EMI repaid from SB,
 ' marked on the schedule with its interest/principal split and the principal due read back; a
 ' pre-closure of the rest entered.
 ' The accounts are kept at branch 1019, a copy of branch 1: the code reads an account's branch from the
@@ -90,6 +91,12 @@ Public Class LoanJobTests
         Assert.True(sbAc.GetRecord(sb)) : Assert.True(loanAc.GetRecord(loan))
         Assert.Equal(100000D, sbAc.AccountMaster.ClearBalance)
         Assert.Equal(-100000D, loanAc.AccountMaster.ClearBalance)
+        ' The schedule shows it paid out; a second call finds nothing left to disburse and posts nothing.
+        Dim paidOut As DataRow = disb.GetList(loan).Rows(0)
+        Assert.Equal(100000D, CDec(paidOut("ActualAmount")))
+        Assert.Equal(WorkingDate, CDate(paidOut("ActualDate")))
+        Assert.True(disb.GenerateDisbVoucher(WorkingDate, CLng(loan), CLng(sb), 2, 1, 1, 3, Br, "", "", 0D, "", "", 0D, ""), disb.ErrorStr)
+        Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
 
         ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
         Dim first As DataRow = sch.Rows(0)
