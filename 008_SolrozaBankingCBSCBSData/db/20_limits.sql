@@ -28,6 +28,7 @@ CREATE TABLE SecurityData (
   SecurityType smallint,
   SerialNumber smallint NOT NULL,
   FieldNumber smallint NOT NULL,
+  Caption varchar(100),
   ValueN money,
   ValueV varchar(255),
   ValueD datetime,
@@ -173,4 +174,31 @@ CREATE TABLE GoldRate (
   EffectiveDate datetime NOT NULL PRIMARY KEY,
   Rate money
 )
+GO
+
+-- A revision of a security's value waiting for a supervisor (bSecurityValueUpdation / dSecurityValueUpdation:
+-- BatchId is the next number; PassReject authorises it and moves the limit and the security data).
+IF OBJECT_ID('SecurityValueUpdate') IS NULL
+CREATE TABLE SecurityValueUpdate (
+  BatchId int NOT NULL PRIMARY KEY,
+  Acno numeric(18,0), BranchCode int, LimitNo smallint, SecurityType smallint, SecuritySrNo smallint,
+  OldValue varchar(30), NewValue varchar(30), Authorised smallint, AuthorisedDate datetime, Status smallint,
+  TerminalId int, Operator int, Supervisor int, ValutionCharge money, ValuerName varchar(100), Remarks varchar(255),
+  ValuationDate datetime, ValutionAmount money
+)
+GO
+
+-- The securities held against a limit (bSecurityDetails; the revaluation sets their StockValue by account and limit).
+IF OBJECT_ID('SecurityDetails') IS NULL
+CREATE TABLE SecurityDetails (
+  Acno numeric(18,0) NOT NULL, LimitNo smallint NOT NULL, SerialNo smallint NOT NULL, BranchCode int,
+  SecurityType smallint, Weight money, TotalValue money, StockValue money, MarginPercentage decimal(9,4),
+  Operator int, Supervisor int, Authorised smallint, Status smallint,
+  PRIMARY KEY (Acno, LimitNo, SerialNo)
+)
+GO
+
+-- Starting row: gold ornaments, a security nature of base 1 (the revaluation updates only the security
+-- data whose code is a security nature).
+INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO

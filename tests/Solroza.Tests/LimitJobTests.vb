@@ -80,6 +80,23 @@ Public Class LimitJobTests
         Assert.True(ac.GetRecord(adv))
         Assert.Equal(-30000D, ac.AccountMaster.ClearBalance)
         Assert.True(New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, scroll, LoanJobTests.Br))
+
+        ' The gold's value (field 99) in the limit's security data is revalued from 60000 to 70000; its
+        ' enterer can't pass the revision; another supervisor's pass moves the security data, and the limit
+        ' by the 10000 (amount 60000, stock 70000), whose drawing power the code raises to 63000.
+        Assert.True(New bSecurityData With {.BranchCode = LoanJobTests.Br, .Acno = adv, .LimitNumber = 1, .SerialNumber = 1, .SecurityBaseCode = 1,
+            .SecurityCode = 1, .FieldNumber = 99, .ValueN = 60000D, .Status = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bSecurityValueUpdation With {.BranchCode = LoanJobTests.Br, .Acno = adv, .LimitNo = 1, .SecurityType = "1", .SecuritySrNo = 1,
+            .OldValue = "60000", .NewValue = "70000", .OperatorID = "1", .ValuationDate = LoanJobTests.WorkingDate}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim reval As New bSecurityValueUpdation
+        Assert.False(reval.PassReject(1, adv, EnumClass.TransactionPassRejectEnum.Pass, 1, LoanJobTests.Br, 1))
+        Assert.Equal(reval.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0026") & "|", reval.strError)
+        Assert.True(reval.PassReject(2, adv, EnumClass.TransactionPassRejectEnum.Pass, 1, LoanJobTests.Br, 1), reval.strError)
+        Dim data As New bSecurityData
+        Assert.True(data.GetRecord(LoanJobTests.Br, adv, 1, 1, 99))
+        Assert.Equal(70000D, data.ValueN)
+        Assert.True(lmt.GetRecord(adv, 1))
+        Assert.Equal({60000D, 70000D, 63000D}, {lmt.Amount, lmt.StockValue, lmt.DrawingPower})
     End Sub
 
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
