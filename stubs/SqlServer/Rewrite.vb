@@ -147,8 +147,8 @@ Public Module Rewrite
             Select Case t.K
                 Case TT.G : sb.Append("("c) : EmitTo(t.Kids, sb) : sb.Append(")"c)
                 Case TT.W
-                    If t.Id AndAlso i + 1 < l.Count AndAlso l(i + 1).K = TT.G AndAlso Text.RegularExpressions.Regex.IsMatch(t.T, "^[A-Za-z_][A-Za-z0-9_$]*$") Then
-                        sb.Append(t.T.ToLowerInvariant())   ' a function's name
+                    If t.Id AndAlso i + 1 < l.Count AndAlso l(i + 1).K = TT.G AndAlso Text.RegularExpressions.Regex.IsMatch(t.T, "^[A-Za-z_][A-Za-z0-9_$]*$") AndAlso Not (i > 0 AndAlso l(i - 1).Is("TABLE", "INTO")) Then
+                        sb.Append(t.T.ToLowerInvariant())   ' a function's name (not a table's before its column list)
                     ElseIf t.Id Then
                         sb.Append(Name(t.T))
                     Else
