@@ -6498,7 +6498,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum LimitProcessAgainst
-        Securityline
+        Securityline = 1
     End Enum
 
     Public Enum enumBaseRBI
