@@ -7,7 +7,7 @@ Public Class bInsuranceSlabDtl
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInsuranceSlabDtl"
 
 
-    Public InsuranceSlabDtlColl As New bInsuranceSlablDtlColl
+    Public InsuranceSlabDtlColl As bInsuranceSlablDtlColl
     Private rsMain As DataTable
     Private dr As DataRow
     Private mvarBranchCode As Integer 'local copy
@@ -295,6 +295,7 @@ Public Class bInsuranceSlabDtl
     ''' Fills InsuranceSlabDtlColl instead of this record, and always returns Nothing.
     ''' </summary>
     Public Function GetRecordAll(ByRef Acno As Double, ByRef LimitNo As Short, ByRef SecuritySrNo As Short, ByRef blnForUpdate As Boolean, ByRef IsDummy As Boolean)
+        InsuranceSlabDtlColl = New bInsuranceSlablDtlColl
         InsuranceSlabDtlColl.GetRecords(Acno, LimitNo, SecuritySrNo, blnForUpdate, IsDummy)
         GetRecordAll = Nothing
     End Function
