@@ -260,7 +260,7 @@ Public Class bGoldSecurity
                 rsMain = New DataTable
                 GetRecord(Acno, 0)
             End If
-            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain)
+            If UpdateMode = DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
             ' FillRs writes into Rows(0). On update, rsMain must still hold the row from an
             ' earlier GetRecord, otherwise this throws.
             Call FillRs()
