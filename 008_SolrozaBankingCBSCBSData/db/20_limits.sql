@@ -188,13 +188,65 @@ CREATE TABLE SecurityValueUpdate (
 )
 GO
 
--- The securities held against a limit (bSecurityDetails; the revaluation sets their StockValue by account and limit).
+-- The securities held against a limit or a customer's security line (bSecurityDetails; the revaluation sets
+-- their StockValue by account and limit; a pass authorises them), and those being entered (the Entry table,
+-- per DummyNode, cleared by dLimit.InitialisePool / DeleteFromDummyTables).
 IF OBJECT_ID('SecurityDetails') IS NULL
 CREATE TABLE SecurityDetails (
-  Acno numeric(18,0) NOT NULL, LimitNo smallint NOT NULL, SerialNo smallint NOT NULL, BranchCode int,
+  Acno numeric(18,0), LimitNo smallint, SerialNo smallint, BranchCode int, CustNo int, Code smallint, CustSecLineNo int,
   SecurityType smallint, Weight money, TotalValue money, StockValue money, MarginPercentage decimal(9,4),
-  Operator int, Supervisor int, Authorised smallint, Status smallint,
-  PRIMARY KEY (Acno, LimitNo, SerialNo)
+  Operator int, Supervisor int, Authorised smallint, Status smallint
+)
+GO
+IF OBJECT_ID('SecurityDetailsEntry') IS NULL
+CREATE TABLE SecurityDetailsEntry (
+  Acno numeric(18,0), LimitNo smallint, SerialNo smallint, BranchCode int, CustNo int, Code smallint, CustSecLineNo int,
+  SecurityType smallint, TotalValue money, Status smallint, DummyNode smallint
+)
+GO
+
+-- A limit's insurance being entered, cleared with the entry table above by account and DummyNode.
+IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0), LimitNo smallint, DummyNode smallint)
+GO
+IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry (Acno numeric(18,0), LimitNo smallint, DummyNode smallint)
+GO
+
+-- A customer's security line (bCustomerSecurityLine: numbered per customer; a limit against it draws on its
+-- drawing power less used amount, dCustomerSecurityLine.GetAvailableDrawingPower).
+IF OBJECT_ID('CustomerSecurityLine') IS NULL
+CREATE TABLE CustomerSecurityLine (
+  CustNo int NOT NULL, SecurityCrLineNo int NOT NULL, BranchCode int, SecurityCode smallint, SecurityValue money,
+  EffectiveDate datetime, RenewalDate datetime, Margin decimal(9,4), DrawingPower money, UsedAmount money,
+  Remarks varchar(255), Status smallint, Authorised smallint, Operator int, Supervisor int, StockFreq smallint,
+  InspFreq smallint, InspBy varchar(50), InspDate datetime, InspRenewalDate datetime, IsChargesReg smallint,
+  RegistrationDate datetime, ReceiptRef varchar(50), AuthorityNature varchar(50),
+  PRIMARY KEY (CustNo, SecurityCrLineNo)
+)
+GO
+
+-- A limit of an account (bLimit / dLimit: numbered per account by GetNextLimitNo; Authorised 1 until passed).
+IF OBJECT_ID('Limit') IS NULL
+CREATE TABLE Limit (
+  BranchCode int, Acno numeric(18,0) NOT NULL, LimitNumber smallint NOT NULL, FileCode varchar(50), Nature smallint,
+  SecurityCode smallint, Amount money, SanctionDate datetime, EffectiveDate datetime, RenewalDate datetime,
+  Margin decimal(9,4), StockValue money, DrawingPower money, DPEffectiveDate datetime, DocumentType smallint,
+  DocumentValue money, StampAmount money, DocumentDate datetime, DocEffectiveDate datetime, DocRenewalDate datetime,
+  DocDetails varchar(255), Status smallint, Operator int, Supervisor int, Authorised smallint, CreatedOn datetime,
+  ModifiedOn datetime, Flag smallint, StockEffectiveDate datetime, StockRenewalDate datetime, StockFreq smallint,
+  InspFreq smallint, InspBy varchar(50), InspDate datetime, InspRenewalDate datetime, CustCreditLineNo int,
+  PurposeId smallint, SchemeId smallint, IndustryId smallint, AgainstSecurityLine smallint, IsChargesReg smallint,
+  RegistrationDate datetime, ReceiptRef varchar(50), AuthorityNature varchar(50),
+  PRIMARY KEY (Acno, LimitNumber)
+)
+GO
+
+-- The gold weighed against a limit (bGoldSecurity / dGoldSecurity: where Acno and LimitNo).
+IF OBJECT_ID('GoldSecurity') IS NULL
+CREATE TABLE GoldSecurity (
+  Acno numeric(18,0) NOT NULL, LimitNo smallint NOT NULL, BranchCode int, GrossWeight decimal(12,3), NetWeight decimal(12,3),
+  Rate money, TotalValue money, Category varchar(50), TotalItems smallint, Remarks varchar(255), Operator int,
+  Supervisor int, Authorised smallint, Status smallint,
+  PRIMARY KEY (Acno, LimitNo)
 )
 GO
 

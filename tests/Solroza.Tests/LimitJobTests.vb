@@ -7,6 +7,8 @@ Imports Solroza.Banking.CBS.Enums
 ' credit line of 500000 under the bank's line, a limit of 50000 under it on her cash-credit account
 ' (type 40, base type 4) against the gold at a margin of 10%, whose drawing power the code raises to
 ' 54000, passed; a debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
+' Then the gold is revalued to 70000 (bSecurityValueUpdation), and a gold loan limit (bLimit) gets her
+' gold weighed against it (bGoldSecurity) once passed.
 Public Class LimitJobTests
 
     <Fact>
@@ -97,6 +99,33 @@ Public Class LimitJobTests
         Assert.Equal(70000D, data.ValueN)
         Assert.True(lmt.GetRecord(adv, 1))
         Assert.Equal({60000D, 70000D, 63000D}, {lmt.Amount, lmt.StockValue, lmt.DrawingPower})
+
+        ' Her gold loan: a limit of 40000 against her security line at a margin of 25% (bLimit), whose stock the
+        ' code takes at the amount and its drawing power at 30000; her gold (10 g net, 12 g gross, at the day's
+        ' rate) is weighed against it only once the limit is passed, which draws her credit line to 90000.
+        ' (Its dates as its date boxes give them, as text: FillRs tests the stock dates it copies from them against "".)
+        Dim wd As Date = LoanJobTests.WorkingDate
+        Dim gl As New bLimit With {.BranchCode = LoanJobTests.Br, .Acno = adv, .Amount = 40000D, .MarginPercentage = 25, .SecurityCode = 1,
+            .CustCreditLineNo = 1, .AgainstSecurityLine = 1, .SanctionDate = wd, .EffectiveDate = wd.ToString("yyyy-MM-dd"), .RenewalDate = wd.AddYears(1).ToString("yyyy-MM-dd"),
+            .DocEffectiveDate = wd, .DocRenewalDate = wd.AddYears(1), .DocumentDate = wd, .DPEffectiveDate = wd, .Operator_Renamed = 1, .NodeID = 3}
+        Assert.True(gl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), gl.ErrorStr)
+        Assert.Equal({40000D, 30000D}, {gl.StockValue, gl.DrawingPower})
+        Dim gold As New bGoldSecurity With {.Acno = adv, .LimitNo = gl.LimitNumber}
+        Dim found As Boolean
+        Assert.False(gold.IsValidGoldMain(found))
+        Assert.Equal(gold.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0599") & "|", gold.ErrorStr)
+        Assert.True(New bLimit().Pass(EnumClass.AuthoIDEnum.LimitAuthorisation, LoanJobTests.Br, adv, gl.LimitNumber, 2))
+        Assert.True(gold.IsValidGoldMain(found), gold.ErrorStr)
+        Assert.False(found)
+        gold.BranchCode = LoanJobTests.Br : gold.GrossWeight = 12 : gold.NetWeight = 10 : gold.Rate_Renamed = rate.Rate_Renamed
+        gold.TotalValue = gold.NetWeight * gold.Rate_Renamed : gold.TotalItems = 2 : gold.Category = "ORNAMENTS" : gold.Operator_Renamed = 1
+        Assert.True(gold.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim goldBack As New bGoldSecurity With {.Acno = adv, .LimitNo = gl.LimitNumber}
+        Assert.True(goldBack.IsValidGoldMain(found))
+        Assert.True(found)
+        Assert.Equal({10D, 6000D, 60000D}, {goldBack.NetWeight, goldBack.Rate_Renamed, goldBack.TotalValue})
+        Assert.True(lineBack.GetRecord(1, custNo))
+        Assert.Equal(90000D, lineBack.UsedAmount)
     End Sub
 
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
