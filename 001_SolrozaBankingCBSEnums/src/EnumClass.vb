@@ -975,13 +975,13 @@ Public Class EnumClass
     End Enum
 
     Public Enum BaseBillType
-        LocalZonal
+        LocalZonal = 1
         Outstation
         Clearing
         FOutstation
         FLocal
         FClearing
-        Outward
+        Outward = 6
         Purchased
     End Enum
 
