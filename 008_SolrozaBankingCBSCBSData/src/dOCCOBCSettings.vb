@@ -663,10 +663,12 @@ Public Class dOCCOBCReceive
                           " from BranchRunningNumbers where branchcode = '" & pBranchCode & _
                           "'  and UPPER(RunningNoCode) = 'BATCH NO'"
                 rs = GetRecord(pBranchCode, 0, SqlStr)
+                rs.TableName = vcBatchNoBranchTable
                 pNewNo = GetNextBatchNumber(vcBatchNoBranchTable, pBranchCode, vcRunningNoCode)
+                ' The new counter row then takes the first number, as an existing one does above.
+                rs.Rows(0)("lastrunningno") = pNewNo
+                If InsertUpdateRecord(rs) Then Return pNewNo
             End If
-            ' This point is reached only on the new-row path. There the function ends without
-            ' a Return, so it yields the Integer default of 0.
             rs = Nothing
 
         Catch myError As Exception
