@@ -100,11 +100,18 @@ CREATE TABLE IBC (
 )
 GO
 IF OBJECT_ID('OCCOBCReceive') IS NULL
+-- Columns in the order bOCCOBCReceive.FillRs writes them: bOCCOBCRecDtlCol.FillCollection reads the
+-- bill rows of a batch by position (0 BatchNo, 3-16 BaseType..ReturnCode, 37 ReturnCharges).
 CREATE TABLE OCCOBCReceive (
-  BranchCode int,
-  BatchNo int,
-  Status tinyint,
-  ReceiveAuthorised tinyint
+  BatchNo int NOT NULL, ReceiveBy smallint, ReceiveDate datetime, BaseType smallint, BranchCode int NOT NULL,
+  BillType smallint NOT NULL, OccObcNo int NOT NULL, ReceiveYear smallint NOT NULL, OCCAmount money, Commission money,
+  Postage money, Exchange money, Rebate money, ODInterest money, CreditAmount money, Returned tinyint,
+  ReturnCode int, ReceiveAmount money, Operator int, Supervisor int, ReceiveAuthorised tinyint, Realised tinyint,
+  Status tinyint, AdviceDate datetime, ScheduleNumber int, ScheduleType varchar(20), SubTrnCode varchar(20),
+  GLAccount float, SendingBranchCode int, SendingBranchName varchar(100), BankCode int, Particulars varchar(200),
+  ChequeNumber int, ChequeDate datetime, ClearingType varchar(20), chequereference varchar(50), RealiseDate datetime,
+  ReturnCharges money, ClgBankCode int, ClgBranchCode int, ReturnPostage money, isrealised tinyint, iscanceled tinyint,
+  PRIMARY KEY (BranchCode, BatchNo, BillType, OccObcNo, ReceiveYear)
 )
 GO
 IF OBJECT_ID('ICCReceive') IS NULL
