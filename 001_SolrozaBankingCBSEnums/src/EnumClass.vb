@@ -2311,11 +2311,11 @@ Public Class EnumClass
         OBCChangeReal
         OBCSale
         OBSForciblyDue
-        EnRecOBC
-        EN_UN_RECEIVE
-        EN_RE_AUTHORISE
-        EnAuthOBC
-        EnReturnOBC
+        EnRecOBC = 22
+        EN_UN_RECEIVE = 5
+        EN_RE_AUTHORISE = 23
+        EnAuthOBC = 22
+        EnReturnOBC = 8
         EN_REVERT_RECEIVE
         OBCReceiveRevoke
         Insert
