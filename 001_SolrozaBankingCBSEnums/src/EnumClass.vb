@@ -2287,7 +2287,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnIsDespatched
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum EnIsDiscounted
@@ -2299,7 +2299,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnIsRealiseAuthorised
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum EnLocationType
