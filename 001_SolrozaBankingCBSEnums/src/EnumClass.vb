@@ -3681,7 +3681,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum passentrytype
-        CreditEntry
+        CreditEntry = 6
     End Enum
 
     Public Enum PassingIndicatorEnum
