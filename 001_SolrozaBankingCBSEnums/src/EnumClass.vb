@@ -2180,11 +2180,11 @@ Public Class EnumClass
         Discount
         Purchase
         PurchaseEntry
-        Despatch
+        Despatch = 4
         Receipt
-        ReceiptAuthorization
-        RealisedFully
-        RealiseAuthorization
+        ReceiptAuthorization = 7
+        RealisedFully = 6
+        RealiseAuthorization = 9
         ReSet
         Cancellation
         Modified
