@@ -20,14 +20,13 @@ Public Class bOCCOBCRealise
                 .OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveRealise
                 If .GetRecord(pBranchCode, pBatchNo, True, False) Then
                     If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) Then
-                    Else
                         fMarkAsRealised = True
+                    Else
                         ' Messages from the receive object are passed on through this class's
                         ' ErrorStr.
                         ErrorStr += .ErrorStr
                     End If
                 Else
-                    fMarkAsRealised = True
                     ErrorStr += .ErrorStr
                 End If
             End With
