@@ -471,7 +471,8 @@ Partial Public Class bOCCOBCReceive
     ''' <summary>
     ''' Posts one ledger entry of an OCC/OBC receipt (CrDr code 3 or 6 as the callers pass it) through
     ''' bBillsCommon.PostDailyTrans, as the OCC postings of bocc do; the new transaction number comes
-    ''' back in pReturnTrnAuto. On failure the poster's ErrorStr is appended to ErrorStr.
+    ''' back in pReturnTrnAuto. On failure the poster's ErrorStr is appended to ErrorStr. A leg given no
+    ''' transaction type (0) posts as a transfer (3), as bocc's bill postings do.
     ''' </summary>
     Public Function fPostDailyTransaction(ByVal pAmount As Double, ByVal pCrDr As Short, ByVal pParticulars As String, _
                                           ByVal pAcNo As Double, ByVal pBillNo As Integer, ByVal pWorkingDate As Object, _
@@ -480,7 +481,7 @@ Partial Public Class bOCCOBCReceive
                                           ByRef pReturnTrnAuto As Long, ByVal pTrnType As Byte, ByVal pOrgBranchCode As Integer) As Boolean
         Dim objBillsCommon As New bBillsCommon
         fPostDailyTransaction = objBillsCommon.PostDailyTrans(EntryNode, pAmount, pCrDr, pParticulars, pAcNo, pBillNo, pWorkingDate, _
-                                    pByAdvOrCHQ, pTrnType, pVoucherType, 101, 0, BranchCode, Supervisor, Operator_Renamed, 1, "", 0, Nothing, _
+                                    pByAdvOrCHQ, IIf(pTrnType = 0, EnumClass.TransactionTypeEnum.Transfer, pTrnType), pVoucherType, 101, 0, BranchCode, Supervisor, Operator_Renamed, 1, "", 0, Nothing, _
                                     pIsByAdvise, pIsByRecModule, False, True, False, pServiceTaxVoucherInfo, pReturnTrnAuto, Nothing, pOrgBranchCode)
         If Not fPostDailyTransaction Then ErrorStr = ErrorStr & objBillsCommon.ErrorStr
     End Function
