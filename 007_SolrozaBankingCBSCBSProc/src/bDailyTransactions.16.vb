@@ -267,7 +267,8 @@ Partial Public Class bDailyTransactions
 			' (ReverseCreditAfterMaturity), the two legs of an account type transfer
 			' (PouchedTransaction) and, when inserted authorised, the interest application's
 			' (TDIntApplication), a transfer's contra leg (TransferVoucher) and the system's other
-			' entries (OtherTransactions: the year end's PL init legs); Modify takes the
+			' entries (OtherTransactions: the year end's PL init legs) and the bills' legs
+			' (SystemProcess: bBillsCommon.PostDailyTrans, the OBC realisation); Modify takes the
 			' unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
@@ -275,7 +276,7 @@ Partial Public Class bDailyTransactions
 				Or TrnProcessType = TransProcessEnum.ReverseCreditAfterMaturity _
 				Or TrnProcessType = TransProcessEnum.PouchedTransaction _
 				Or ((TrnProcessType = TransProcessEnum.TDIntApplication Or TrnProcessType = TransProcessEnum.TransferVoucher _
-					Or TrnProcessType = TransProcessEnum.OtherTransactions) And mvarAuthorised = 1)) And mvarStatus = 0 Then
+					Or TrnProcessType = TransProcessEnum.OtherTransactions Or TrnProcessType = TransProcessEnum.SystemProcess) And mvarAuthorised = 1)) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()
