@@ -620,3 +620,17 @@ CREATE TABLE GuaranteeExtendHistory (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- A fee posted against the fee the system worked out (bTrnIncomeLekage, BusinessCommon.AddRecToIncomeLekage:
+-- the realised bill's commission and postage legs).
+IF OBJECT_ID('TrnIncomeLekage') IS NULL
+CREATE TABLE TrnIncomeLekage (
+  BranchCode int NOT NULL, TrnDate datetime NOT NULL, DailyAuto int NOT NULL, DrAcNo numeric(18,0), PLAcNo numeric(18,0),
+  CrDr smallint, Particulars varchar(200), CommPatternNo varchar(20), CommSubPatternNo varchar(20), CommChargesNo smallint,
+  OrgCommCharges money, ModifiedCommCharges money, ExchPatternNo varchar(20), ExchSubPatternNo varchar(20),
+  ExchChargesNo smallint, OrgExchCharges money, ModifiedExchCharges money, PostPatternNo varchar(20),
+  PostSubPatternNo varchar(20), PostChargesNo smallint, OrgPostCharges money, ModifiedPostCharges money,
+  isInComeLekage smallint, TrnAmount money,
+  PRIMARY KEY (BranchCode, TrnDate, DailyAuto)
+)
+GO
