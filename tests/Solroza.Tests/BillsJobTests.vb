@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' refused with the code's own message. A letter of credit of 100000 opened on a term deposit account
 ' (J24's type 24: the LC code takes accounts of base types 3, 4 and 6) and passed: its contra entries
 ' go to the currency's LC heads. Two outward bills lodged under the control's branch numbering and
-' verified (a bill without a lorry receipt is refused); two inward bills booked under an inward (IBC)
+' verified (a bill without a lorry receipt is refused); an outward bill despatched, its proceeds received
+' and realised with commission (a receipt not matching the bills' net total is refused); two inward bills booked under an inward (IBC)
 ' control (one without the sending party is refused). A bank guarantee of 100000 with 10% margin issued
 ' under a guarantee limit, extended by 3 months and closed, each step passed by a second user.
 Public Class BillsJobTests
@@ -105,6 +106,67 @@ Public Class BillsJobTests
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1110") & vbCrLf, bad.ErrorStr)
     End Sub
+
+    <Fact>
+    Public Sub AnOutwardBillIsRealisedWithCommission()
+        Client.Run(AddressOf RealiseScenario)
+    End Sub
+
+    ' An outward bill (base 5, FLocal) of 20000 with 150 commission, sent to branch 1 for collection,
+    ' lodged, verified and despatched; the proceeds received from branch 1 (a receive batch) and the batch
+    ' realised: the drawer gets 20000 less the commission, the commission goes to the income head and the
+    ' bill is realised. A batch whose amount differs from its bills' net total is refused.
+    Private Shared Sub RealiseScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim control As bBillsControl = BranchControl(OutwardControl(5, "J22R"))
+        Dim params As New bBankParameters
+        Assert.True(params.GetRecord())
+        Dim yr As Short = Year(CDate(params.YearEndDate))
+        Dim acno As Double = OpenAccountAt(Br, "J22 DRAWER FOUR")
+        Dim bill As bobc = NewBill(control.Code, acno, 20000D)
+        bill.Commission = 150D : bill.sendbankcode = 999998 : bill.sendbranchcode = 1
+        Assert.True(bill.IsValid(), bill.ErrorStr)
+        Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
+        For Each op In {EnumClass.EnOBCOperationType.Verfication, EnumClass.EnOBCOperationType.Despatch}
+            Dim step1 As New bobc
+            Assert.True(step1.GetRecord(Br, control.Code, bill.Number, yr), step1.ErrorStr)
+            step1.OperationType = op : step1.Supervisor = 2
+            step1.despatchdate = WorkingDate : step1.despatchoperator = 1 : step1.despatchsupervisor = 2 : step1.despatchnode = 3
+            Assert.True(step1.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), step1.ErrorStr)
+        Next
+
+        Dim bad As bOCCOBCReceive = NewReceipt(control, bill.Number, yr, 19000D)
+        Assert.False(bad.IsValid())
+        Assert.Equal("Total Received Amount And Total Credited Amount is not same !!" & vbCrLf &
+            bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1222") & vbCrLf, bad.ErrorStr)
+
+        Dim drawer As Decimal = Balance(acno), income As Decimal = Balance(IncomeHead, True)
+        Dim rec As bOCCOBCReceive = NewReceipt(control, bill.Number, yr, 20000D)
+        Assert.True(rec.IsValid(), rec.ErrorStr)
+        Assert.True(rec.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), rec.ErrorStr)
+        Assert.NotEqual(0, rec.BatchNo)
+        Dim realise As New bOCCOBCRealise
+        Assert.True(realise.fMarkAsRealised(Br, rec.BatchNo), realise.ErrorStr)
+
+        Assert.Equal(drawer + 20000D - 150D, Balance(acno))
+        Assert.Equal(income + 150D, Balance(IncomeHead, True))
+        ' A realised bill is closed to further steps (bobc.GetRecord refuses it), so it is read as the lists show it.
+        Dim done As DataTable = Rows("select isrealised, realiseauthorised, status from obc where branchcode = " & Br & " and type = " &
+            control.Code & " and obcno = " & bill.Number & " and year = " & yr)
+        Assert.Equal(1, CInt(done.Rows(0)("isrealised")))
+        Assert.Equal(1, CInt(done.Rows(0)("realiseauthorised")))
+        Assert.Equal(CInt(EnumClass.OBCStatus.OBCStatusRealised), CInt(done.Rows(0)("status")))
+    End Sub
+
+    ' The receive screen: proceeds of one bill collected by branch 1, advised today.
+    Private Shared Function NewReceipt(ByVal control As bBillsControl, ByVal number As Integer, ByVal year As Short, ByVal amount As Decimal) As bOCCOBCReceive
+        Dim rec As New bOCCOBCReceive With {.OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveAdd, .BranchCode = Br,
+            .ReceiveBy = EnumClass.OCCOBCReceiveBy.Collection, .ReceiveDate = WorkingDate, .AdviceDate = WorkingDate, .SendingBranchCode = "1",
+            .ReceiveAmount = amount, .EntryNode = 3, .Operator_Renamed = 1, .Supervisor = 2}
+        rec.vColRecBatch.Add(0, 0, control.BaseType, Br, control.Code, number, year, 20000D)
+        Return rec
+    End Function
 
     ' A bill as the lodging screen fills it: the drawee, the goods sent by lorry, due 30 days on.
     Private Shared Function NewBill(ByVal ctrl As Short, ByVal acno As Double, ByVal amount As Decimal) As bobc
