@@ -975,13 +975,13 @@ Public Class EnumClass
     End Enum
 
     Public Enum BaseBillType
-        LocalZonal
+        LocalZonal = 1
         Outstation
         Clearing
         FOutstation
         FLocal
         FClearing
-        Outward
+        Outward = 6
         Purchased
     End Enum
 
@@ -2180,11 +2180,11 @@ Public Class EnumClass
         Discount
         Purchase
         PurchaseEntry
-        Despatch
+        Despatch = 4
         Receipt
-        ReceiptAuthorization
-        RealisedFully
-        RealiseAuthorization
+        ReceiptAuthorization = 7
+        RealisedFully = 6
+        RealiseAuthorization = 9
         ReSet
         Cancellation
         Modified
@@ -2287,7 +2287,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnIsDespatched
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum EnIsDiscounted
@@ -2299,7 +2299,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnIsRealiseAuthorised
-        Yes
+        Yes = 1
     End Enum
 
     Public Enum EnLocationType
@@ -2311,11 +2311,11 @@ Public Class EnumClass
         OBCChangeReal
         OBCSale
         OBSForciblyDue
-        EnRecOBC
-        EN_UN_RECEIVE
-        EN_RE_AUTHORISE
-        EnAuthOBC
-        EnReturnOBC
+        EnRecOBC = 22
+        EN_UN_RECEIVE = 5
+        EN_RE_AUTHORISE = 23
+        EnAuthOBC = 22
+        EnReturnOBC = 8
         EN_REVERT_RECEIVE
         OBCReceiveRevoke
         Insert
@@ -3681,7 +3681,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum passentrytype
-        CreditEntry
+        CreditEntry = 6
     End Enum
 
     Public Enum PassingIndicatorEnum
