@@ -66,11 +66,12 @@ Friend Module BranchSetup
         Return New DataCommon().OpenDataTable(sql, dt, "t")
     End Function
 
-    ' The vouchers of the scroll that holds the account's waiting voucher, passed one by one (the
-    ' system's charge vouchers are plain debits and credits, not a transfer batch), by the admin unless given.
+    ' The vouchers of the scroll that holds the account's waiting voucher (status 0: a rejected one keeps
+    ' authorised 0), passed one by one (the system's charge vouchers are plain debits and credits, not a
+    ' transfer batch), by the admin unless given.
     Public Sub PassWaiting(ByVal br As Integer, ByVal acno As Double, Optional ByVal supervisor As Integer = 1)
-        Dim waiting As DataTable = Rows("select auto from dailytransactions where authorised = 0 and branchcode = " & br &
-            " and scrollid = (select max(scrollid) from dailytransactions where authorised = 0 and acno = " & acno & ")")
+        Dim waiting As DataTable = Rows("select auto from dailytransactions where authorised = 0 and status = 0 and branchcode = " & br &
+            " and scrollid = (select max(scrollid) from dailytransactions where authorised = 0 and status = 0 and acno = " & acno & ")")
         Assert.NotEqual(0, waiting.Rows.Count)
         For Each r As DataRow In waiting.Rows
             Dim autho As New bDailyTransactions With {.Supervisor = supervisor, .AuthorisationNode = 3}
