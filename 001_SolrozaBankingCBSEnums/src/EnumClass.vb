@@ -5617,8 +5617,8 @@ Public Class EnumClass
         Cumulative_Deposits_Premature_Withdrawal_with_tds
         Term_Deposit_Interest_Payment_With_TDS
         Term_Deposit_Interest_Payment
-        Term_Deposit_Premature_Transfer_to_SB
-        Certificate_Of_Deposit_Premature_Withdrawal_with_tds
+        Term_Deposit_Premature_Transfer_to_SB = 1509
+        Certificate_Of_Deposit_Premature_Withdrawal_with_tds = 1324
         Term_Deposit_Cash_Deposit
         Cumulative_DPT_Interest_Accrued
         Term_Deposit_Interest_Provision
@@ -6001,8 +6001,8 @@ Public Class EnumClass
         PartWithdrawal_A
         DepositCreation_A
         DepositLoanCreation_A
-        Maturity_A
-        IntUpdationBatchSelCusVchr_A
+        Maturity_A = 1509
+        IntUpdationBatchSelCusVchr_A = 1708
         SafiBatchTrnVchr_A
         Prefex_A
         ClearingInstrument
