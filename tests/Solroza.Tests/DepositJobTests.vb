@@ -139,7 +139,8 @@ Public Class DepositJobTests
     ' passed transfer from the SB account: 10000 made today, 5000 made 7 months ago. Both balances follow.
     ' The older one read back as of the working date is premature: the pattern's premature rate for 12
     ' months (6.5 against 7.5, the code's penalty) on its 214 days, 190.55, rounded to the rupee as the
-    ' branch's type parameters ask: 191; its principal goes back to SB by a premature transfer voucher.
+    ' branch's type parameters ask: 191; its principal goes back to SB by a premature transfer voucher,
+    ' whose SaveDepositTransaction posts the interest legs (paid at the cash counter) and closes the row.
     ' A plain credit voucher on an FD account is refused.
     Private Shared Sub TransferScenario()
         EnterRatePattern()
@@ -152,7 +153,7 @@ Public Class DepositJobTests
         For Each d In {New With {.Amount = 10000D, .Opened = WorkingDate}, New With {.Amount = 5000D, .Opened = WorkingDate.AddMonths(-7)}}
             Dim fd As Double = DailyDepositJobTests.OpenAccount(cust, "KIRAN DAS", 20)
             Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = d.Amount, .DepositDate = d.Opened,
-                .DateOfDeposit = d.Opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+                .DateOfDeposit = d.Opened, .ProvisionDate = d.Opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
                 .InterestRate = 7.5D, .MaturityDate = d.Opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = d.Amount * 1.075D}
             Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim sbBefore As Decimal = Balance(sb)
@@ -174,7 +175,7 @@ Public Class DepositJobTests
         AddHandler run.ApplProvAcAmount, Sub(ac As Double, k As Short, dep As Short, amt As Decimal) provided(ac) = amt
         Dim payable As Decimal = Balance(PayableHead, True)
         run.CalculateInt()
-        Assert.Equal(207D, provided(fds(1)))
+        Assert.Equal(205D, provided(fds(1)))
         Assert.False(provided.ContainsKey(fds(0)))
         Assert.Equal(payable + provided.Values.Sum(), Balance(PayableHead, True))
         Dim early As New bDepositMaster
@@ -189,6 +190,7 @@ Public Class DepositJobTests
         dr.VoucherType = EnumClass.VoucherTypesEnum.Term_Deposit_Premature_Transfer_to_SB : dr.DepositNumber = 1
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Assert.True(dr.SaveDepositTransaction(), dr.ErrorStr)
         Dim cr As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.Credit, 5000D, "J16 FD CLOSURE")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
@@ -196,6 +198,15 @@ Public Class DepositJobTests
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, Br), autho.ErrorStr)
         Assert.Equal(sb0 + 5000D, Balance(sb))
+        ' The deposit row is closed (status 9) with its closing date and amount: principal and premature interest.
+        Dim closed As New bDepositMaster
+        Assert.True(closed.GetRecord(fds(1), 1))
+        Assert.Equal(9S, closed.Status)
+        Assert.Equal(WorkingDate, CDate(closed.ClosingDate))
+        Assert.Equal(5191D, closed.ClosingAmount)
+        ' A TD account's balance is its open deposit rows: none is left (the newer FD's account keeps its own).
+        Assert.False(New bAcClosing().IsLiveDeposit(fds(1)))
+        Assert.True(New bAcClosing().IsLiveDeposit(fds(0)))
     End Sub
 
     ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
