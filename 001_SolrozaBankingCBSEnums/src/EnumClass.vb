@@ -4695,8 +4695,8 @@ Public Class EnumClass
         eFlg_BR
         eACTypeBankCode
         CashWithdrawal
-        Contra
-        Clearing
+        Contra = 6
+        Clearing = 68
         LimitPayment
         ContraCredit
         ContraDebit
@@ -4777,7 +4777,7 @@ Public Class EnumClass
         NotDefined
         Lien_Debit
         Lien_Credit
-        Supplementary
+        Supplementary = 3
     End Enum
 
     Public Enum TransactionPassRejectEnum
