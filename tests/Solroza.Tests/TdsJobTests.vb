@@ -53,8 +53,8 @@ Public Class TdsJobTests
         Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
 
         ' A year's interest applied on a deposit of 100000 at 12% of each (bFDProvision): 12000 is over
-        ' the income tax code's limit, so 1200 of TDS is deducted from the second depositor; the
-        ' exempted first one gets the interest whole.
+        ' the income tax code's limit, so 1200 of TDS is debited (CrDr 6) to the second depositor; the
+        ' exempted first one gets the interest whole, credited (CrDr 3) as to the other.
         IncomeTaxCode()
         For Each ac As Double In {small, fd}
             Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = ac, .Scheme = DepositType, .DepositAmount = 100000D,
@@ -65,8 +65,8 @@ Public Class TdsJobTests
             Dim apply As New bFDProvision With {.IntDate = WorkingDate, .PartyEffect = True, .Operator_Renamed = 1}
             apply.ApplyIntForAc(ac, Br)
         Next
-        Assert.Equal({"12000.0000| Interest Receive ", "1200.0000| TDS Deduction "}, Vouchers(small))
-        Assert.Equal({"12000.0000| Interest Receive "}, Vouchers(fd))
+        Assert.Equal({"3|12000.0000| Interest Receive ", "6|1200.0000| TDS Deduction "}, Vouchers(small))
+        Assert.Equal({"3|12000.0000| Interest Receive "}, Vouchers(fd))
     End Sub
 
     ' Income tax code 24: 10% above 10000 a year (bIncomeTax), entered once.
@@ -76,10 +76,10 @@ Public Class TdsJobTests
         Assert.True(it.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' The amounts and particulars of the account's vouchers, in order.
+    ' The natures (3 credit, 6 debit), amounts and particulars of the account's vouchers, in order.
     Private Shared Function Vouchers(ByVal acno As Double) As String()
-        Return (From r As DataRow In Rows("select amount, particulars from dailytransactions where acno = " & acno & " order by auto").Rows
-                Select CDec(r(0)).ToString("0.0000") & "|" & CStr(r(1))).ToArray()
+        Return (From r As DataRow In Rows("select crdr, amount, particulars from dailytransactions where acno = " & acno & " order by auto").Rows
+                Select CInt(r(0)) & "|" & CDec(r(1)).ToString("0.0000") & "|" & CStr(r(2))).ToArray()
     End Function
 
     ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
