@@ -4979,8 +4979,8 @@ Public Class EnumClass
         PouchedTransaction
         DuplicateCardIssueCharges
         CR_TRN
-        Authorisation
-        SystemProcess
+        Authorisation = 5
+        SystemProcess = 13
         UserProcess
         BCCTT_Transfer
         CashierMovement

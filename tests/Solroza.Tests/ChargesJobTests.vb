@@ -48,7 +48,6 @@ Public Class ChargesJobTests
             Assert.Equal(55D * books, charge)
             Assert.Equal(5D * books, tax)
             Assert.True(issue.GenerateChargesVouchers(Br, sb, 25 * books, 1, 3, charge, charge, 1))
-            PassWaiting(Br, sb)
             Assert.Equal(1000D - charge, Balance(sb))
             ' The tax logged against the charge's debit voucher, as the code's vouchers log it.
             Dim debit As Integer = CInt(Rows("select max(auto) from dailytransactions where branchcode = " & Br & " and acno = " & sb).Rows(0)(0))

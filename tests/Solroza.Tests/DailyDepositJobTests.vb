@@ -92,7 +92,9 @@ Public Class DailyDepositJobTests
         CreatePostingProcedures()
         Dim coll As Double = agent.CollectionAccount
         GovernmentJobTests.Transfer(Br, CommissionHead, coll, 120D, "J17 FLOAT")
+        Dim held As Decimal = Balance(coll)
         Assert.True(trn.GenerateEntry(AgentCode, AgentCode, WorkingDate, Br, True), trn.ErrorStr)
+        Assert.Equal(held - 120D, Balance(coll))
         Dim vch As DataTable = BranchSetup.Rows("select acno, crdr, amount from dailytransactions where vouchertype = " & CInt(EnumClass.VoucherTypesEnum.VchrDailyDeposit) &
             " and authorised = 1 and acno in (" & dd1 & ", " & dd2 & ", " & coll & ") order by auto desc")
         Dim got As String = String.Join(" ", vch.Select().Take(3).Select(Function(r) CDbl(r("acno")) & "/" & CInt(r("crdr")) & "/" & CDec(r("amount")).ToString("0")))

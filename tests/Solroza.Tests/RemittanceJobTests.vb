@@ -131,8 +131,7 @@ Public Class RemittanceJobTests
                 .ChargeDebitBy = EnumClass.YesNoEnum.Yes, .DebitAcno = sb, .Particulars = "J13 DD CANCEL", .OperatorID = 1, .Supervisor = 2}
             Assert.True(cancel.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), cancel.ErrorStr)
             Assert.True(String.IsNullOrEmpty(cancel.ErrorStr), cancel.ErrorStr)
-            ' The refund (Dr the payable head, Cr the account) waits on the draft's own scroll and is passed there.
-            PassWaiting(Br, sb)
+            ' The refund (Dr the payable head, Cr the account) is saved passed: its balances move at once.
             batch = cancel.BatchNo
         Next
         Dim ac As New bAccounts
