@@ -1272,8 +1272,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum BooleanDataNullEnum
-        Yes
-        No
+        Yes = 1
+        No = 0
     End Enum
 
     Public Enum BooleanEnum
