@@ -1272,8 +1272,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum BooleanDataNullEnum
-        Yes
-        No
+        Yes = 1
+        No = 0
     End Enum
 
     Public Enum BooleanEnum
@@ -4979,8 +4979,8 @@ Public Class EnumClass
         PouchedTransaction
         DuplicateCardIssueCharges
         CR_TRN
-        Authorisation
-        SystemProcess
+        Authorisation = 5
+        SystemProcess = 13
         UserProcess
         BCCTT_Transfer
         CashierMovement
