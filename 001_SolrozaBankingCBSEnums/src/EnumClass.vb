@@ -6002,7 +6002,7 @@ Public Class EnumClass
         DepositCreation_A
         DepositLoanCreation_A
         Maturity_A = 1509
-        IntUpdationBatchSelCusVchr_A = 1708
+        IntUpdationBatchSelCusVchr_A = 1707
         SafiBatchTrnVchr_A
         Prefex_A
         ClearingInstrument
