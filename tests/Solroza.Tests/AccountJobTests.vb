@@ -162,10 +162,10 @@ Public Class AccountJobTests
         OpenHead(head, "J06 TRANSFER DEBITS")
         SetPassingLimit(9, 100000D)
 
-        Dim dr As bDailyTransactions = Voucher(head, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Dim dr As bDailyTransactions = Voucher(1, head, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J06 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(acno, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(1, acno, EnumClass.TransactionNatureEnum.Credit, amount, "J06 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         ' Not cr.IsValid(): gBranchCode reads a branch only from 13 digits, so the voucher check takes
@@ -174,12 +174,5 @@ Public Class AccountJobTests
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
     End Sub
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J06 TRANSFER", .OperatorID = 1, .EntryNode = 3}
-    End Function
 
 End Class

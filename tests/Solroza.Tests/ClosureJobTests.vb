@@ -165,22 +165,15 @@ Public Class ClosureJobTests
         Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
 
-        Dim dr As bDailyTransactions = Voucher(Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D)
+        Dim dr As bDailyTransactions = Voucher(1, Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D, "J25 TRANSFER")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(ac.AcNo, EnumClass.TransactionNatureEnum.Credit, 1000D)
+        Dim cr As bDailyTransactions = Voucher(1, ac.AcNo, EnumClass.TransactionNatureEnum.Credit, 1000D, "J25 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
         Return ac.AcNo
-    End Function
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J25 TRANSFER", .OperatorID = 1, .EntryNode = 3}
     End Function
 
 End Class

@@ -87,7 +87,7 @@ Public Class DayEndJobTests
             Assert.True(New bDayBegin().OpenBankSystemLock())
 
             ' A voucher on the old date is now refused.
-            Dim late As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+            Dim late As bDailyTransactions = Voucher(Branch, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J26 TRANSFER")
             Assert.False(late.IsValid())
             Assert.Equal(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
         Finally
@@ -273,10 +273,10 @@ Public Class DayEndJobTests
 
 
     Private Shared Function EnterBatch(ByVal amount As Decimal, Optional ByVal crAc As Double = CrHead, Optional ByVal day As Date = #12/14/2026#) As Integer
-        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, day)
+        Dim dr As bDailyTransactions = Voucher(Branch, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J26 TRANSFER", day)
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, day)
+        Dim cr As bDailyTransactions = Voucher(Branch, crAc, EnumClass.TransactionNatureEnum.Credit, amount, "J26 TRANSFER", day)
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
@@ -288,13 +288,5 @@ Public Class DayEndJobTests
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(how, scroll, Branch), autho.ErrorStr)
     End Sub
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, Optional ByVal day As Date = #12/14/2026#) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Branch,
-            .TrnDate = day, .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3,
-            .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J26 TRANSFER", .OperatorID = 1, .EntryNode = 3}
-    End Function
 
 End Class

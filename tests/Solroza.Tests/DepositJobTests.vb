@@ -186,12 +186,12 @@ Public Class DepositJobTests
         Assert.Equal(191D, early.PreMatureInterest)
         ' Its premature closure: Dr the deposit (premature transfer to SB) / Cr SB, passed.
         Dim sb0 As Decimal = Balance(sb)
-        Dim dr As bDailyTransactions = GovernmentJobTests.Voucher(Br, fds(1), EnumClass.TransactionNatureEnum.TransferDebit, 5000D, "J16 FD CLOSURE")
+        Dim dr As bDailyTransactions = Voucher(Br, fds(1), EnumClass.TransactionNatureEnum.TransferDebit, 5000D, "J16 FD CLOSURE")
         dr.VoucherType = EnumClass.VoucherTypesEnum.Term_Deposit_Premature_Transfer_to_SB : dr.DepositNumber = 1
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         Assert.True(dr.SaveDepositTransaction(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.Credit, 5000D, "J16 FD CLOSURE")
+        Dim cr As bDailyTransactions = Voucher(Br, sb, EnumClass.TransactionNatureEnum.Credit, 5000D, "J16 FD CLOSURE")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
@@ -211,10 +211,10 @@ Public Class DepositJobTests
 
     ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
     Private Shared Sub OpenByTransfer(ByVal sb As Double, ByVal fd As Double, ByVal amount As Decimal)
-        Dim dr As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J16 FD OPENING")
+        Dim dr As bDailyTransactions = Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J16 FD OPENING")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = GovernmentJobTests.Voucher(Br, fd, EnumClass.TransactionNatureEnum.Credit, amount, "J16 FD OPENING")
+        Dim cr As bDailyTransactions = Voucher(Br, fd, EnumClass.TransactionNatureEnum.Credit, amount, "J16 FD OPENING")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber : cr.DepositNumber = 1
         ' A plain credit voucher on a term deposit account is refused by the code's check.
         Assert.False(cr.IsValid())

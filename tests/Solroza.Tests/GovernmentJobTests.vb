@@ -158,11 +158,4 @@ Public Class GovernmentJobTests
         Return cr.TrnAuto
     End Function
 
-    Friend Shared Function Voucher(ByVal br As Integer, ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal, ByVal particulars As String) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = br, .TrnDate = WorkingDate,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.TransferDebit, EnumClass.VoucherTypesEnum.DebitVoucher, EnumClass.VoucherTypesEnum.CreditVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = particulars, .OperatorID = 1, .EntryNode = 3}
-    End Function
-
 End Class

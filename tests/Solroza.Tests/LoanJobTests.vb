@@ -182,21 +182,14 @@ Public Class LoanJobTests
 
     ' Dr one account / Cr the other as one transfer scroll at the branch; gives the scroll number.
     Friend Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal) As Integer
-        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Dim dr As bDailyTransactions = Voucher(Br, drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J19 LOAN")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(Br, crAc, EnumClass.TransactionNatureEnum.Credit, amount, "J19 LOAN")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Return dr.ScrollID
-    End Function
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = Br, .TrnDate = WorkingDate,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J19 LOAN", .OperatorID = 1, .EntryNode = 3}
     End Function
 
     ' An authorised customer (created once per run) with an account of the type, passed; a loan

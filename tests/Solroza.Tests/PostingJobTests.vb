@@ -37,7 +37,7 @@ Public Class PostingJobTests
         Assert.Equal(cr0.ClearBalance, cr1.ClearBalance)
 
         ' A voucher of no amount is refused by the code's own check.
-        Dim nil As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 0D)
+        Dim nil As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 0D, "J07 TRANSFER")
         Assert.False(nil.IsValid())
         Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
 
@@ -69,7 +69,7 @@ Public Class PostingJobTests
     Private Shared Sub LockedBranchScenario()
         SetBranchLock(1)
         Try
-            Dim v As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+            Dim v As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
             Assert.False(v.IsValid())
             Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0015") & "|", v.ErrorStr)
         Finally
@@ -83,7 +83,7 @@ Public Class PostingJobTests
     End Sub
 
     Private Shared Sub OtherDateScenario()
-        Dim v As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, 10D)
+        Dim v As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
         v.TrnDate = WorkingDate.AddDays(1)
         Assert.False(v.IsValid())
         Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", v.ErrorStr)
@@ -94,36 +94,16 @@ Public Class PostingJobTests
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
-        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount)
+        Dim dr As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J07 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+        Dim cr As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J07 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Assert.NotEqual(0, dr.ScrollID)
         Return dr.ScrollID
-    End Function
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Dim v As New bDailyTransactions
-        v.TrnProcessType = EnumClass.TransProcessEnum.Entry
-        v.BranchCode = 1
-        v.TrnDate = WorkingDate
-        v.AcNo = acno
-        v.CrDr = crdr
-        v.Amount = amount
-        v.TrnType = 3
-        v.VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer
-        v.VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher)
-        v.CurrencyCode = "INR"
-        v.CurrencyRate = 1
-        v.CurrencyAmount = amount
-        v.Particulars = "J07 TRANSFER"
-        v.OperatorID = 1
-        v.EntryNode = 3
-        Return v
     End Function
 
     Private Shared Sub SetBranchLock(ByVal value As Short)

@@ -38,7 +38,7 @@ Public Class RemittanceJobTests
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 20000D, Nothing), Br), fund.ErrorStr)
 
         ' A draft without its payee is refused by the code's own check.
-        Dim nil As bDailyTransactions = Voucher(DDHead, EnumClass.TransactionNatureEnum.Credit, 5000D)
+        Dim nil As bDailyTransactions = Voucher(Br, DDHead, EnumClass.TransactionNatureEnum.Credit, 5000D, "J13 REMITTANCE")
         nil.VoucherType = EnumClass.VoucherTypesEnum.DemandDraft
         nil.RemitDetails = Draft(first, "")
         Assert.False(nil.IsValid())
@@ -255,10 +255,10 @@ Public Class RemittanceJobTests
     ' remittance details a pay order.
     Friend Shared Function Transfer(ByVal drAc As Double, ByVal crAc As Double, ByVal amount As Decimal, ByVal dd As bTrnRemitDetails,
                                     Optional ByVal branch As Integer = Br) As Integer
-        Dim dr As bDailyTransactions = Voucher(drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, branch)
+        Dim dr As bDailyTransactions = Voucher(branch, drAc, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J13 REMITTANCE")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(crAc, EnumClass.TransactionNatureEnum.Credit, amount, branch)
+        Dim cr As bDailyTransactions = Voucher(branch, crAc, EnumClass.TransactionNatureEnum.Credit, amount, "J13 REMITTANCE")
         If dd IsNot Nothing Then
             ' The draft's details are saved with the voucher at data entry.
             cr.VoucherType = If(dd.ModuleType = EnumClass.ModuleTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.DemandDraft, EnumClass.VoucherTypesEnum.PayOrder)
@@ -270,14 +270,6 @@ Public Class RemittanceJobTests
         Assert.True(cr.IsValid(), cr.ErrorStr)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Return dr.ScrollID
-    End Function
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal,
-                                    Optional ByVal branch As Integer = Br) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = branch, .TrnDate = WorkingDate,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J13 REMITTANCE", .OperatorID = 1, .EntryNode = 3}
     End Function
 
 

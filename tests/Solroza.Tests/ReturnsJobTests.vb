@@ -165,11 +165,11 @@ Public Class ReturnsJobTests
         OpenHead(DrHead, "J35 SALARIES PAYABLE")
         OpenHead(CrHead, "J35 SALARY CLEARING")
         SetPassingLimit(9, 100000D)
-        Dim dr As bDailyTransactions = Voucher(DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D)
+        Dim dr As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D, "J35 SALARY")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         For Each amount As Decimal In {100D, 200D, 300D}
-            Dim cr As bDailyTransactions = Voucher(CrHead, EnumClass.TransactionNatureEnum.Credit, amount)
+            Dim cr As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J35 SALARY")
             cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
             Assert.True(cr.IsValid(), cr.ErrorStr)
             Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
@@ -202,13 +202,6 @@ Public Class ReturnsJobTests
 
 
 
-
-    Private Shared Function Voucher(ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal) As bDailyTransactions
-        Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
-            .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.Credit, EnumClass.VoucherTypesEnum.CreditVoucher, EnumClass.VoucherTypesEnum.DebitVoucher),
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J35 SALARY", .OperatorID = 1, .EntryNode = 3}
-    End Function
 
     ' An authorised customer and an SB account (type 10) for it, passed by a second user (as J06 opens one).
     Private Shared Function OpenSb(ByVal name As String) As Double
@@ -288,10 +281,10 @@ Public Class ReturnsJobTests
         Dim waiting As DataTable = New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1, file)
         Assert.Equal(staff.Keys.ToList(), waiting.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AccountNo"))).ToList())
 
-        Dim dr As bDailyTransactions = Voucher(SalaryHead, EnumClass.TransactionNatureEnum.TransferDebit, staff.Values.Sum())
+        Dim dr As bDailyTransactions = Voucher(1, SalaryHead, EnumClass.TransactionNatureEnum.TransferDebit, staff.Values.Sum(), "J35 SALARY")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         For Each row As DataRow In waiting.Rows
-            Dim cr As bDailyTransactions = Voucher(CDbl(row("AccountNo")), EnumClass.TransactionNatureEnum.Credit, CDec(row("Salary")))
+            Dim cr As bDailyTransactions = Voucher(1, CDbl(row("AccountNo")), EnumClass.TransactionNatureEnum.Credit, CDec(row("Salary")), "J35 SALARY")
             cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
             Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Next
@@ -312,7 +305,7 @@ Public Class ReturnsJobTests
 
         ' A salary line of no amount is refused by the code's own check.
         Dim nil As New bStaffSalary
-        Assert.False(nil.IsValidSalary(Voucher(staff.Keys.First(), EnumClass.TransactionNatureEnum.Credit, 0D), False, 9))
+        Assert.False(nil.IsValidSalary(Voucher(1, staff.Keys.First(), EnumClass.TransactionNatureEnum.Credit, 0D, "J35 SALARY"), False, 9))
         Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
     End Sub
 
@@ -365,9 +358,9 @@ Public Class ReturnsJobTests
         OpenHead(AlmHead, "J34 CALL MONEY LENT")
         OpenHead(AlmFunding, "J34 ALM FUNDING")
         SetPassingLimit(9, 100000D)
-        Dim dr As bDailyTransactions = Voucher(AlmHead, EnumClass.TransactionNatureEnum.TransferDebit, 90000D)
+        Dim dr As bDailyTransactions = Voucher(1, AlmHead, EnumClass.TransactionNatureEnum.TransferDebit, 90000D, "J35 SALARY")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(AlmFunding, EnumClass.TransactionNatureEnum.Credit, 90000D)
+        Dim cr As bDailyTransactions = Voucher(1, AlmFunding, EnumClass.TransactionNatureEnum.Credit, 90000D, "J35 SALARY")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}

@@ -43,7 +43,7 @@ Public Class ThirdPartyJobTests
         GovernmentJobTests.Transfer(Br, FundHead, sb, 5000D, "J31 FUNDING")
 
         ' A premium debit dated a day the branch is not working on is refused by the code's own check.
-        Dim late As bDailyTransactions = GovernmentJobTests.Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, 1200D, "J31 PREMIUM")
+        Dim late As bDailyTransactions = Voucher(Br, sb, EnumClass.TransactionNatureEnum.TransferDebit, 1200D, "J31 PREMIUM")
         late.TrnDate = WorkingDate.AddDays(1)
         Assert.False(late.IsValid())
         Assert.Equal(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
