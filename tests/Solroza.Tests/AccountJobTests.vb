@@ -21,7 +21,7 @@ Public Class AccountJobTests
     End Sub
 
     Private Shared Sub MakerCheckerScenario()
-        Dim ac As bAccounts = OpenSb(NewCustomer("MEERA DAS"), "MEERA DAS", 0)
+        Dim ac As bAccounts = OpenSb(NewCustomer(1, "MEERA DAS", customerType:=1), "MEERA DAS", 0)
         Dim pass As New bAccounts With {.Supervisor = 1, .AuthoNode = 3}
         Assert.False(pass.Pass(ac.AcNo))
         Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0073") & "|", pass.ErrorStr)
@@ -33,15 +33,6 @@ Public Class AccountJobTests
         Assert.False(lien.IsValid())
         Assert.Equal(lien.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1008") & "|", lien.ErrorStr)
     End Sub
-
-    Friend Shared Function NewCustomer(ByVal name As String) As Integer
-        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual, .CustomerType = 1,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-        Return no
-    End Function
 
 
     Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
@@ -69,8 +60,8 @@ Public Class AccountJobTests
     End Function
 
     Private Shared Sub AccountScenario()
-        Dim cust As Integer = NewCustomer("ASHA RAO")
-        Dim joint As Integer = NewCustomer("RAVI RAO")
+        Dim cust As Integer = NewCustomer(1, "ASHA RAO", customerType:=1)
+        Dim joint As Integer = NewCustomer(1, "RAVI RAO", customerType:=1)
         Dim supervisor As Integer = Checker()
 
         Dim first As bAccounts = OpenSb(cust, "ASHA RAO", joint)

@@ -17,24 +17,37 @@ Friend Module BranchSetup
         FirstEntryByTransfer()
     End Sub
 
-    ' An authorised customer (of the income tax code) with a passed account of the type at the branch.
-    Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10, Optional ByVal itCode As Short = 0) As Double
+    ' An authorised customer of the branch (with its e-mail, income tax code and customer type where given).
+    Public Function NewCustomer(ByVal br As Integer, ByVal name As String, Optional ByVal title As String = "MR", Optional ByVal email As String = Nothing,
+                                Optional ByVal itCode As Short = 0, Optional ByVal customerType As Short = 0) As Integer
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1, .ITCode = itCode}
+        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual, .CustomerType = customerType,
+            .BranchCode = br, .TITLE = title, .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1, .ITCode = itCode,
+            .EmailID = email, .EmailAllowed = If(String.IsNullOrEmpty(email), 0S, 1S)}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Return no
+    End Function
+
+    ' An account of the type at the branch for the customer (a new one unless given), passed by the supervisor
+    ' (none: left unpassed); otherBranch lets other branches post to it (gBranchCode reads 13-digit numbers).
+    Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10, Optional ByVal custNo As Integer = 0,
+                                  Optional ByVal supervisor As Integer = 2, Optional ByVal otherBranch As Boolean = False, Optional ByVal processOver As Boolean = True) As Double
+        If custNo = 0 Then custNo = NewCustomer(br, name)
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(br, acType)
         ac.AcNo = If(last = 0, br * 1000000000L + acType * 1000000L + 1, last + 1)
         ac.BranchCode = br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
+        ac.CustomerNumber = custNo : ac.Name = name
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
+        If processOver Then ac.ProcessOver = 1
+        If otherBranch Then ac.AllowAccessFromOtherBranch = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
         ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = br
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
+        If supervisor = 0 Then Return ac.AcNo
+        Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
         Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
         Return ac.AcNo
     End Function

@@ -123,8 +123,8 @@ Public Class BrivoToTests
             inr.RTGSInAcNo = CLng(InHead)
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
-        dblSb = OpenAccount("NEHA JOSHI", 10)
-        dblLoan = OpenAccount("NEHA JOSHI", 50)
+        dblSb = OpenAccountAt(Br, "NEHA JOSHI", 10, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
+        dblLoan = OpenAccountAt(Br, "NEHA JOSHI", 50, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
         ' The loan's details, from which the posting splits its repayment (FillLoanInfo).
         Assert.True(New bLoanDetails With {.Acno = dblLoan, .BranchCode = Br, .Principle = 18000D, .NumberOfInst = 12, .InstFrequency = 1,
             .InstallmentType = 1, .InstalmentAmount = 1500D, .FirstInstDate = #1/14/2027#, .NextInstDate = #1/14/2027#,
@@ -163,25 +163,5 @@ Public Class BrivoToTests
         Assert.Equal({0D, 0D, 0D, 1500D}, CStr(spl.Rows(0)("MOFParticulars")).Split("|"c).Skip(5).Take(4).Select(Function(v) CDec(v)).ToArray())
         Assert.Equal(1500D, CDec(spl.Rows(0)("MOFAmount")))
     End Sub
-
-    ' An authorised customer with an account of the type at the branch, as the account opening screen saves it.
-    Private Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(Br, acType)
-        ac.AcNo = If(last = 0, Br * 1000000000L + acType * 1000000L + 1, last + 1)
-        ac.BranchCode = Br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Return ac.AcNo
-    End Function
 
 End Class

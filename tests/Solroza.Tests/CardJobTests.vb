@@ -29,8 +29,8 @@ Public Class CardJobTests
 
         For Each limit As Decimal In {20000D, 80000D}
             Dim name As String = If(limit < 50000D, "ANIL VERMA", "REKHA PILLAI")
-            Dim cust As Integer
-            Dim acno As Long = OpenSb(name, checker, cust)
+            Dim cust As Integer = NewCustomer(1, name)
+            Dim acno As Long = CLng(OpenAccountAt(1, name, 10, cust, checker))
 
             ' The card request, entered and authorised.
             Dim req As New bCustomerCardRequest With {.BranchCode = 1, .CustNo = cust, .AcNo = acno, .RecordDate = WorkingDate,
@@ -86,27 +86,5 @@ Public Class CardJobTests
             Assert.Equal(granted, read.DayLimit1)
         Next
     End Sub
-
-    ' An authorised customer with an SB account (type 10) passed by the checker.
-    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer, ByRef custNo As Integer) As Long
-        custNo = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = custNo, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(custNo, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
-        ac.CustomerNumber = custNo : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return CLng(ac.AcNo)
-    End Function
 
 End Class

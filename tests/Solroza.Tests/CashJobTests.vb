@@ -31,7 +31,7 @@ Public Class CashJobTests
         Dim before As New bCashier
         Assert.True(before.GetRecordByCurrCode(1, "INR", teller))
 
-        Dim sb As Double = OpenSb("LATA IYER", teller)
+        Dim sb As Double = OpenAccountAt(1, "LATA IYER", 10, NewCustomer(1, "LATA IYER", "MS"), teller)
         Dim dep As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcReceipt, 1000D)
         dep.C500 = 2
         dep.DivertForAutho = True
@@ -258,28 +258,6 @@ Public Class CashJobTests
             .CurrencyAmount = amount : .Particulars = "J08 CASH" : .OperatorID = teller : .EntryNode = terminal
         End With
         Return t
-    End Function
-
-    ' An authorised customer with an SB account (type 10) passed by the teller.
-    Private Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = checker, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
     End Function
 
 

@@ -53,8 +53,8 @@ Public Class ChequeJobTests
 
         ' The first book goes to a new SB account, marked by the maker and passed by a checker.
         ChequeBooksForSb()
-        Dim custNo As Integer
-        Dim acno As Double = OpenSb("MEERA NAIR", custNo)
+        Dim custNo As Integer = NewCustomer(1, "MEERA NAIR")
+        Dim acno As Double = OpenAccountAt(1, "MEERA NAIR", 10, custNo)
         Dim issue As New bChequeBookStockTrnBr With {.BranchCode = 1, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
             .StartPage = start, .lngNoOfBooks = 1, .CurrencyCode = "INR", .lngUserID = 1, .DispatchThru = "BY HAND"}
         Assert.True(issue.MarkChequeBookForCustomer(False), issue.ErrorStr)
@@ -116,27 +116,6 @@ Public Class ChequeJobTests
         sb.CheqBkFacilityApplicable = 1
         Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
-
-    ' An authorised customer and a passed SB account of branch 1, as J06 opens them.
-    Private Shared Function OpenSb(ByVal name As String, ByRef no As Integer) As Double
-        no = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR") : ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
-    End Function
 
     ' The head office is branch 9999 (the code reads branch 0 as 9999): entered once like branch 1.
     Private Shared Sub HeadOffice()

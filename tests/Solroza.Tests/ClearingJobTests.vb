@@ -265,11 +265,7 @@ Public Class ClearingJobTests
 
     ' An authorised customer with a passed SB account (type 10).
     Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
-        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim no As Integer = NewCustomer(1, name)
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(1, 10)

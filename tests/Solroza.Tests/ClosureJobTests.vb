@@ -147,33 +147,16 @@ Public Class ClosureJobTests
 
     ' An authorised customer with an SB account (type 10) passed by the checker, credited 1000 from the head.
     Private Shared Function OpenSb(ByVal name As String, ByVal supervisor As Integer) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
-        ac.CustomerNumber = no : ac.Name = name : ac.AllowAccessFromOtherBranch = 1
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-
+        Dim acno As Double = OpenAccountAt(1, name, 10, 0, supervisor, True)
         Dim dr As bDailyTransactions = Voucher(1, Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D, "J25 TRANSFER")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(1, ac.AcNo, EnumClass.TransactionNatureEnum.Credit, 1000D, "J25 TRANSFER")
+        Dim cr As bDailyTransactions = Voucher(1, acno, EnumClass.TransactionNatureEnum.Credit, 1000D, "J25 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
-        Return ac.AcNo
+        Return acno
     End Function
 
 End Class

@@ -24,8 +24,8 @@ Public Class DailyDepositJobTests
 
     Private Shared Sub CollectionScenario()
         OpenBranch()
-        Dim cust As Integer = NewCustomer("GOPAL RAO")
-        Dim sb As Double = OpenAccount(cust, "GOPAL RAO", 10)
+        Dim cust As Integer = NewCustomer(Br, "GOPAL RAO")
+        Dim sb As Double = OpenAccountAt(Br, "GOPAL RAO", 10, cust, Checker(), True)
 
         ' The daily deposit scheme (type 30): commission to a PL head, 2% penalty on premature closure; one
         ' naming a commission head that does not exist is refused by the code's check.
@@ -126,7 +126,7 @@ Public Class DailyDepositJobTests
         Assert.Equal(7.1D, back0.InterestRate)
         ' The account's opening makes its master from the parameters: maturity after 15 years (extended 20),
         ' the year's deposit limit; a deposit of the year is recorded on it.
-        Dim ppf As Double = OpenAccount(NewCustomer("MEERA IYER"), "MEERA IYER", 31)
+        Dim ppf As Double = OpenAccountAt(Br, "MEERA IYER", 31, NewCustomer(Br, "MEERA IYER"), Checker(), True)
         Dim m As New bPPFMaster
         Assert.True(m.GetRecord(ppf))
         Assert.Equal(WorkingDate.AddYears(15), CDate(m.MaturityDate))
@@ -153,7 +153,7 @@ Public Class DailyDepositJobTests
         OpenBranch()
         RDPenalCharge()
         For Each late In {New With {.Behind = 1S, .Penalty = 10D}, New With {.Behind = 2S, .Penalty = 25D}}
-            Dim rd As Double = OpenAccount(NewCustomer("ASHA NAIR"), "ASHA NAIR", 25)
+            Dim rd As Double = OpenAccountAt(Br, "ASHA NAIR", 25, NewCustomer(Br, "ASHA NAIR"), Checker(), True)
             Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = rd, .Scheme = 25, .DepositDate = WorkingDate.AddMonths(-3),
                 .DateOfDeposit = WorkingDate.AddMonths(-3), .PeriodMonth = 12, .InstallmentAmount = 100D, .DepositAmount = 100D * (3 - late.Behind),
                 .PaidInstallment = 3S - late.Behind, .DueInstallament = 3S, .InstallmentDueDate = WorkingDate.AddDays(-10), .PenalPattern = 1,
@@ -206,36 +206,9 @@ Public Class DailyDepositJobTests
         Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    Friend Shared Function NewCustomer(ByVal name As String, Optional ByVal email As String = "") As Integer
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1,
-            .EmailID = email, .EmailAllowed = If(email = "", 0S, 1S)}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Return no
-    End Function
-
-    ' An account of the type for the customer, entered by admin and passed by the checker.
-    Friend Shared Function OpenAccount(ByVal custNo As Integer, ByVal name As String, ByVal acType As Short) As Double
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(Br, acType)
-        ac.AcNo = If(last = 0, Br * 1000000000L + acType * 1000000L + 1, last + 1)
-        ac.BranchCode = Br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
-        ac.CustomerNumber = custNo : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1 : ac.AllowAccessFromOtherBranch = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = Checker(), .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
-    End Function
-
     ' A daily deposit account (type 30) of 50 a day for 12 months, with its deposit row.
     Private Shared Function OpenDailyDeposit(ByVal custNo As Integer, ByVal name As String) As Double
-        Dim acno As Double = OpenAccount(custNo, name, 30)
+        Dim acno As Double = OpenAccountAt(Br, name, 30, custNo, Checker(), True)
         Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = acno, .Scheme = 30, .DepositDate = WorkingDate, .DateOfDeposit = WorkingDate,
             .PeriodMonth = 12, .InstallmentFrequency = 3, .InstallmentAmount = 50D, .Agent = AgentCode, .MaturityDate = WorkingDate.AddMonths(12),
             .Status = EnumClass.AccountStatusEnum.OpenAccount}

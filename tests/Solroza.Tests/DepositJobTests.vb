@@ -51,10 +51,10 @@ Public Class DepositJobTests
     ' the receipt is in custody.
     Private Shared Sub OpeningScenario()
         EnterRatePattern()
-        Dim cust As Integer = NewCustomer("USHA MENON")
+        Dim cust As Integer = NewCustomer(1, "USHA MENON", "MS")
         For Each d In {New With {.Amount = 10000D, .Months = 12S, .Rate = 7.5D, .Maturity = 10750D},
                        New With {.Amount = 5000D, .Months = 6S, .Rate = 6D, .Maturity = 5150D}}
-            Dim fd As Double = OpenAccount(cust, "USHA MENON", 20)
+            Dim fd As Double = OpenAccountAt(1, "USHA MENON", 20, cust, Checker(), True)
             Dim dm As New bDepositMaster
             With dm
                 .BranchCode = 1 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
@@ -92,7 +92,7 @@ Public Class DepositJobTests
     ' for 6 months and matures on 14-Jun-2027 with 10609.
     Private Shared Sub RenewalScenario()
         EnterRatePattern()
-        Dim fd As Double = OpenAccount(NewCustomer("SUDHA PAI"), "SUDHA PAI", 20)
+        Dim fd As Double = OpenAccountAt(1, "SUDHA PAI", 20, NewCustomer(1, "SUDHA PAI", "MS"), Checker(), True)
         Dim opened As Date = WorkingDate.AddMonths(-6)
         Dim dm As New bDepositMaster With {.BranchCode = 1, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = opened,
             .DateOfDeposit = opened, .PeriodMonth = 6, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
@@ -146,12 +146,12 @@ Public Class DepositJobTests
         EnterRatePattern()
         DailyDepositJobTests.OpenBranch()
         OpenHead(FundsHead, "J16 FD FUNDS", Br)
-        Dim cust As Integer = DailyDepositJobTests.NewCustomer("KIRAN DAS")
-        Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "KIRAN DAS", 10)
+        Dim cust As Integer = NewCustomer(Br, "KIRAN DAS")
+        Dim sb As Double = OpenAccountAt(Br, "KIRAN DAS", 10, cust, Checker(), True)
         GovernmentJobTests.Transfer(Br, FundsHead, sb, 20000D, "J16 FUNDS")
         Dim fds As New List(Of Double)
         For Each d In {New With {.Amount = 10000D, .Opened = WorkingDate}, New With {.Amount = 5000D, .Opened = WorkingDate.AddMonths(-7)}}
-            Dim fd As Double = DailyDepositJobTests.OpenAccount(cust, "KIRAN DAS", 20)
+            Dim fd As Double = OpenAccountAt(Br, "KIRAN DAS", 20, cust, Checker(), True)
             Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = d.Amount, .DepositDate = d.Opened,
                 .DateOfDeposit = d.Opened, .ProvisionDate = d.Opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
                 .InterestRate = 7.5D, .MaturityDate = d.Opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = d.Amount * 1.075D}
@@ -225,32 +225,6 @@ Public Class DepositJobTests
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, Br), autho.ErrorStr)
     End Sub
-
-    Private Shared Function NewCustomer(ByVal name As String) As Integer
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Return no
-    End Function
-
-    ' An account of the type (10 SB, 20 FD) for the customer, entered by admin and passed by the checker.
-    Friend Shared Function OpenAccount(ByVal custNo As Integer, ByVal name As String, ByVal acType As Short) As Double
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, acType)
-        ac.AcNo = If(last = 0, 1000000001L + acType * 1000000L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
-        ac.CustomerNumber = custNo : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1 : ac.AllowAccessFromOtherBranch = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = Checker(), .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
-    End Function
 
 
 End Class

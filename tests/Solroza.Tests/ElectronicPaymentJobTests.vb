@@ -83,7 +83,7 @@ Public Class ElectronicPaymentJobTests
         If sb <> 0 Then Return sb
         OpenHead(FundHead, "J14 FUNDING", Br)
         FirstEntryByTransfer()
-        sb = RemittanceJobTests.OpenSb("MEENA IYER", Br)
+        sb = OpenAccountAt(Br, "MEENA IYER", 10, NewCustomer(Br, "MEENA IYER", "MS"))
         Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, RemittanceJobTests.Transfer(FundHead, sb, 50000D, Nothing, Br), Br), fund.ErrorStr)
         Return sb

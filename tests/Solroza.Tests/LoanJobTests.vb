@@ -195,23 +195,9 @@ Public Class LoanJobTests
     ' An authorised customer (created once per run) with an account of the type, passed; a loan
     ' account carries its sanctioned limit.
     Friend Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal limit As Decimal) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = Br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(Br, acType)
-        ac.AcNo = If(last = 0, Br * 1000000000L + acType * 1000000L + 1, last + 1)
-        ac.BranchCode = Br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        If acType <> LoanType Then PassAccount(ac.AcNo)
-        Return ac.AcNo
+        Dim acno As Double = OpenAccountAt(Br, name, acType, supervisor:=0)
+        If acType <> LoanType Then PassAccount(acno)
+        Return acno
     End Function
 
 End Class

@@ -33,7 +33,7 @@ Public Class RemittanceJobTests
         Dim first As Integer = DraftStock()
 
         FirstEntryByTransfer()
-        Dim sb As Double = OpenSb("ASHA RAO")
+        Dim sb As Double = OpenAccountAt(Br, "ASHA RAO", 10, NewCustomer(Br, "ASHA RAO", "MS"))
         Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 20000D, Nothing), Br), fund.ErrorStr)
 
@@ -113,7 +113,7 @@ Public Class RemittanceJobTests
         RemitParameters(EnumClass.RemittanceParam.DDByBranch, DDHead, "J13 DEMAND DRAFTS", "DD")
         Dim first As Integer = DraftStock()
         FirstEntryByTransfer()
-        Dim sb As Double = OpenSb("MEERA IYER")
+        Dim sb As Double = OpenAccountAt(Br, "MEERA IYER", 10, NewCustomer(Br, "MEERA IYER", "MS"))
         Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 20000D, Nothing), Br), fund.ErrorStr)
         For i As Integer = 0 To 1
@@ -169,7 +169,7 @@ Public Class RemittanceJobTests
         OpenHead(FundHead, "J13 FUNDING", Br)
         RemitParameters(EnumClass.RemittanceParam.POByBranch, POHead, "J13 PAY ORDERS", "PO")
         FirstEntryByTransfer()
-        Dim sb As Double = OpenSb("RAJ MEHTA")
+        Dim sb As Double = OpenAccountAt(Br, "RAJ MEHTA", 10, NewCustomer(Br, "RAJ MEHTA", "MS"))
         Dim fund As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(fund.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, Transfer(FundHead, sb, 10000D, Nothing), Br), fund.ErrorStr)
         ' Numbers after those of earlier runs.
@@ -273,28 +273,6 @@ Public Class RemittanceJobTests
     End Function
 
 
-
-    ' An authorised customer with a passed SB account (type 10) of the branch.
-    Friend Shared Function OpenSb(ByVal name As String, Optional ByVal branch As Integer = Br) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = branch, .TITLE = "MS", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(branch, 10)
-        ac.AcNo = If(last = 0, branch * 1000000000L + 10000001L, last + 1)
-        ac.BranchCode = branch : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = branch
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = 2, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
-    End Function
 
 
 End Class

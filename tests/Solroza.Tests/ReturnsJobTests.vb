@@ -145,7 +145,7 @@ Public Class ReturnsJobTests
     End Sub
 
     Private Shared Sub StatementScenario()
-        Dim acno As Double = OpenSb("LATA IYER")
+        Dim acno As Double = OpenAccountAt(1, "LATA IYER", 10, NewCustomer(1, "LATA IYER", "MS"), Checker(), processOver:=False)
         Dim book As New bPassBook With {.BranchCode = 1, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
             .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
         Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -203,29 +203,6 @@ Public Class ReturnsJobTests
 
 
 
-    ' An authorised customer and an SB account (type 10) for it, passed by a second user (as J06 opens one).
-    Private Shared Function OpenSb(ByVal name As String) As Double
-        Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = 1, .TITLE = "MS", .Name = name, .OpenDate = #12/14/2026#, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-        Dim checkerCode As Integer = Checker()
-        Dim ac As New bAccounts
-        ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
-        ac.CustomerNumber = no : ac.Name = name
-        ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
-        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
-        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
-        Dim pass As New bAccounts With {.Supervisor = checkerCode, .AuthoNode = 3}
-        Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
-        Return ac.AcNo
-    End Function
-
     <Fact>
     Public Sub AnInspectionWithANegativeFindingIsPassedAndMarksTheCustomer()
         Client.Run(AddressOf InspectionScenario)
@@ -234,7 +211,7 @@ Public Class ReturnsJobTests
     ' An inspection of an account entered by admin waits in the account's list, is passed by the
     ' checker and then gives its customer a negative inspection status; a second one is rejected.
     Private Shared Sub InspectionScenario()
-        Dim cust As Integer = AccountJobTests.NewCustomer("RAJ KUMAR")
+        Dim cust As Integer = NewCustomer(1, "RAJ KUMAR", customerType:=1)
         Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "RAJ KUMAR", 0)
         Dim supervisor As Integer = Checker()
         For Each finding As Short In {2S, 1S}
@@ -270,7 +247,7 @@ Public Class ReturnsJobTests
         Dim file As String = "SAL" & Now.Ticks
         Dim staff As New Dictionary(Of Double, Decimal)
         For Each item In {Tuple.Create("MEERA NAIR", 25000D), Tuple.Create("JOHN DSOUZA", 31000D)}
-            Dim ac As bAccounts = AccountJobTests.OpenSb(AccountJobTests.NewCustomer(item.Item1), item.Item1, 0)
+            Dim ac As bAccounts = AccountJobTests.OpenSb(NewCustomer(1, item.Item1, customerType:=1), item.Item1, 0)
             Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
             Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
             Dim sal As New bStaffSalary With {.IsNewAcc = True, .AcNo = CStr(ac.AcNo), .Name = item.Item1, .Salary = item.Item2,
@@ -318,7 +295,7 @@ Public Class ReturnsJobTests
 
     ' A cheque-book and a statement request of one account wait in the queue; the first is delivered.
     Private Shared Sub RequestScenario()
-        Dim cust As Integer = AccountJobTests.NewCustomer("NITA SEN")
+        Dim cust As Integer = NewCustomer(1, "NITA SEN", customerType:=1)
         Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "NITA SEN", 0)
         Dim codes As New List(Of Integer)
         For Each request As Short In {1S, 2S}

@@ -78,11 +78,7 @@ Public Class SharesJobTests
     ' An authorised customer with a passed account of the type at the branch (branch 1's numbers are
     ' read as another branch's by gBranchCode, so the account allows access from other branches).
     Friend Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal br As Integer) As Double
-        Dim no As Integer = New dCustomer().GetNextCustomerNo()
-        Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-            .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
-        Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
+        Dim no As Integer = NewCustomer(br, name)
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(br, acType)

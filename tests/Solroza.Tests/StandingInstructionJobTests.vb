@@ -23,14 +23,14 @@ Public Class StandingInstructionJobTests
         DailyDepositJobTests.OpenBranch()
         OpenHead(DepositJobTests.FundsHead, "J16 FD FUNDS", Br)
         AlertOnSINotExecuted()
-        Dim cust As Integer = DailyDepositJobTests.NewCustomer("LATA NAIR", "lata@example.com")
+        Dim cust As Integer = NewCustomer(Br, "LATA NAIR", email:="lata@example.com")
         ' An instruction without its expiry date is refused by the code's check.
-        Dim bad As SI = NewSI(DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), OpenRD(cust))
+        Dim bad As SI = NewSI(OpenAccountAt(Br, "LATA NAIR", 10, cust, Checker(), True), OpenRD(cust))
         bad.ExpiryDate = Nothing
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1344") & "|", bad.ErrorStr)
         For Each funds As Decimal In {1000D, 0D}
-            Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "LATA NAIR", 10), rd As Double = OpenRD(cust)
+            Dim sb As Double = OpenAccountAt(Br, "LATA NAIR", 10, cust, Checker(), True), rd As Double = OpenRD(cust)
             If funds > 0 Then GovernmentJobTests.Transfer(Br, DepositJobTests.FundsHead, sb, funds, "J15 FUNDS")
             Dim si As SI = NewSI(sb, rd)
             Assert.True(si.IsValid(), si.ErrorStr)
@@ -79,9 +79,9 @@ Public Class StandingInstructionJobTests
 
     Private Shared Sub SweepScenario()
         DailyDepositJobTests.OpenBranch()
-        Dim cust As Integer = DailyDepositJobTests.NewCustomer("ANIL JOSHI")
-        Dim source As Double = DailyDepositJobTests.OpenAccount(cust, "ANIL JOSHI", 10)
-        Dim dest As Double = DailyDepositJobTests.OpenAccount(cust, "ANIL JOSHI", 10)
+        Dim cust As Integer = NewCustomer(Br, "ANIL JOSHI")
+        Dim source As Double = OpenAccountAt(Br, "ANIL JOSHI", 10, cust, Checker(), True)
+        Dim dest As Double = OpenAccountAt(Br, "ANIL JOSHI", 10, cust, Checker(), True)
         ' A sweep without its source account is refused by the code's check. (Its account checks refuse an
         ' SB source too: they compare the base type with EnumClass.BaseType.Passbook, a placeholder value 2.)
         Dim bad As New bFundsSweeping With {.BranchCode = Br, .DestinationAcno = dest, .MaxAmtForTrf = 5000D,
@@ -111,9 +111,9 @@ Public Class StandingInstructionJobTests
     ' and activated by the checker; a link asked for on the FD account itself is refused by the code's check.
     Private Shared Sub FlexiScenario()
         DailyDepositJobTests.OpenBranch()
-        Dim cust As Integer = DailyDepositJobTests.NewCustomer("RAJ MEHTA")
-        Dim sb As Double = DailyDepositJobTests.OpenAccount(cust, "RAJ MEHTA", 10)
-        Dim fd As Double = DailyDepositJobTests.OpenAccount(cust, "RAJ MEHTA", 20)
+        Dim cust As Integer = NewCustomer(Br, "RAJ MEHTA")
+        Dim sb As Double = OpenAccountAt(Br, "RAJ MEHTA", 10, cust, Checker(), True)
+        Dim fd As Double = OpenAccountAt(Br, "RAJ MEHTA", 20, cust, Checker(), True)
         Dim bad As New bFlexiActivate With {.Acno = fd}
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0668") & "|", bad.ErrorStr)
@@ -139,7 +139,7 @@ Public Class StandingInstructionJobTests
 
     ' An RD account (type 25) of 100 a month for 12 months, with its deposit row.
     Private Shared Function OpenRD(ByVal custNo As Integer) As Double
-        Dim acno As Double = DailyDepositJobTests.OpenAccount(custNo, "LATA NAIR", 25)
+        Dim acno As Double = OpenAccountAt(Br, "LATA NAIR", 25, custNo, Checker(), True)
         Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = acno, .Scheme = 25, .DepositDate = WorkingDate, .DateOfDeposit = WorkingDate,
             .PeriodMonth = 12, .InstallmentFrequency = 1, .InstallmentAmount = 100D, .MaturityDate = WorkingDate.AddMonths(12),
             .Status = EnumClass.AccountStatusEnum.OpenAccount}

@@ -22,8 +22,8 @@ Public Class TdsJobTests
     Private Shared Sub TdsScenario()
         FourDigitBranch(Br, "J24 BRANCH")
         RatePatterns()
-        Dim fd As Double = OpenAccountAt(Br, "J24 DEPOSITOR ONE", DepositType, TaxCode)
-        Dim small As Double = OpenAccountAt(Br, "J24 DEPOSITOR TWO", DepositType, TaxCode)
+        Dim fd As Double = OpenAccountAt(Br, "J24 DEPOSITOR ONE", DepositType, NewCustomer(Br, "J24 DEPOSITOR ONE", itCode:=TaxCode))
+        Dim small As Double = OpenAccountAt(Br, "J24 DEPOSITOR TWO", DepositType, NewCustomer(Br, "J24 DEPOSITOR TWO", itCode:=TaxCode))
         Dim cust As Integer = Customer(fd)
 
         Dim interest As New bFDInterest With {.IntDate = WorkingDate}
