@@ -54,7 +54,7 @@ Public Class GovernmentJobTests
         End If
 
         ' Two challans collected in cash, each with the next branch scroll number of the sub-head.
-        Dim tax0 As Decimal = Balance(TaxHead)
+        Dim tax0 As Decimal = Balance(TaxHead, True)
         Dim scrolls As New List(Of String)
         For Each c As Object() In {New Object() {2500D, 200S, 192S, "ABCPK1234F"}, New Object() {1500D, 300S, 194S, "ABCPK5678G"}}
             Dim auto As Integer = Cash(TaxHead, CDec(c(0)), "J30 OLTAS CHALLAN")
@@ -68,7 +68,7 @@ Public Class GovernmentJobTests
             Assert.Equal(CDec(c(0)), back.TrnAmount)
             scrolls.Add(back.BranchScrollNo)
         Next
-        Assert.Equal(tax0 + 4000D, Balance(TaxHead))
+        Assert.Equal(tax0 + 4000D, Balance(TaxHead, True))
         Assert.True(sh.GetRecord(SubHead))
         Assert.Equal({"OT" & Format(sh.RunningScrollNo - 1, "0000"), "OT" & Format(sh.RunningScrollNo, "0000")}, scrolls.ToArray())
         ' The branch's OLTAS scroll: the last number issued at the branch for the sub-head.
@@ -114,20 +114,14 @@ Public Class GovernmentJobTests
             um = New bUtilityMaster With {.Acno = PowerHead, .Descr = "J30 ELECTRICITY BOARD", .ServiceType = 1, .CurrencyCode = "INR"}
             Assert.True(um.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
-        Dim power0 As Decimal = Balance(PowerHead)
+        Dim power0 As Decimal = Balance(PowerHead, True)
         Dim bill As Integer = Cash(PowerHead, 850D, "J30 ELECTRICITY BILL")
         Dim ut As New bTrnUtility With {.AutoID = bill, .TrnDate = WorkingDate, .BranchCode = Br, .Acno = PowerHead, .ServiceType = 1,
             .PartyName = "GOPAL SHARMA", .BillNo = "EB-30-1", .BillDate = WorkingDate, .Valid = 1, .paymenttype = 1}
         Assert.True(ut.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bTrnUtility().GetRecord(bill, WorkingDate, Br))
-        Assert.Equal(power0 + 850D, Balance(PowerHead))
+        Assert.Equal(power0 + 850D, Balance(PowerHead, True))
     End Sub
-
-    Private Shared Function Balance(ByVal acno As Double) As Decimal
-        Dim h As New bGLPL
-        Assert.True(h.GetRecord(acno))
-        Return h.ClearBalance
-    End Function
 
     ' A cash credit to the account, passed; gives the voucher's number.
     Private Shared Function Cash(ByVal acno As Double, ByVal amount As Decimal, ByVal particulars As String) As Integer

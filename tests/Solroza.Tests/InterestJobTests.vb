@@ -53,7 +53,7 @@ Public Class InterestJobTests
             ' Applied as on the quarter end: the interest the calculation stored, rounded to the rupee
             ' (the branch's credit round-off 1), is credited to the account and debited to the type's
             ' interest-paid head; the account master's pending interest is cleared.
-            Dim paidBefore As Decimal = Balance(PaidHead)
+            Dim paidBefore As Decimal = Balance(PaidHead, True)
             Dim apply As New bIntApply With {.OperatorID = 1, .EntryNode = 3, .ChkApplyCrInt = 1}
             apply.ApplyIntForAcNo(sb, QuarterEnd)
             Dim ac As New bAccounts
@@ -61,17 +61,11 @@ Public Class InterestJobTests
             Assert.Equal(a.Balance + a.Applied, ac.AccountMaster.ClearBalance)
             Assert.Equal(0D, ac.AccountMaster.CrInterest)
             Assert.Equal(QuarterEnd, CDate(ac.AccountMaster.CrInterestApplDate))
-            Assert.Equal(paidBefore - a.Applied, Balance(PaidHead))
+            Assert.Equal(paidBefore - a.Applied, Balance(PaidHead, True))
             ' The credit is an interest-applied voucher (type 1010, as the savings interest certificate reads it).
             Assert.Equal(1010, CInt(Rows("select vouchertype from dailytransactions where crdr = 3 and particulars like 'Normal Cr. Int.%' and acno = " & sb).Rows(0)(0)))
         Next
     End Sub
-
-    Private Shared Function Balance(ByVal head As Double) As Decimal
-        Dim gl As New bGLPL
-        Assert.True(gl.GetRecord(head))
-        Return gl.ClearBalance
-    End Function
 
     ' The savings type's interest-paid head, set once.
     Private Shared Sub InterestPaidHead()
