@@ -332,7 +332,6 @@ Public Class dAltFriday
     End Function
 
     Public Function DeleteBaseFriday(ByVal mP1 As Date) As Boolean
-        Dim sqlCmd As New OleDbCommand
         Try
             Dim strSQL As String
             strSQL = "DELETE FROM FRIDAYDATE WHERE BASEDT = '" & Format(mP1, SQLDATEFORMAT(False)) & "'"
@@ -345,7 +344,6 @@ Public Class dAltFriday
 
     Public Function InsertUpdateData(ByVal nBASEDate As Integer, ByVal nFromDate As Integer, ByVal nToDate As Integer, ByVal nAmount As Double) As Boolean
         Dim PTbl As New DataTable
-        Dim sqlCmd As New OleDbCommand
 
         Try
             Dim strSQL As String

@@ -419,7 +419,7 @@ Partial Public Class dFriTrans
     ''' </summary>
     Public Function DayEndDateCheckProcess() As Boolean
         Try
-            Dim cmdOraDayBegin As New OleDb.OleDbCommand
+            Dim cmdOraDayBegin As Common.DbCommand = getConnObj().CreateCommand
             cmdOraDayBegin.CommandType = CommandType.StoredProcedure
             cmdOraDayBegin.CommandText = "spDayEndDateCheck"
             ExecuteCommand(cmdOraDayBegin, False)

@@ -45,7 +45,6 @@ Public Class dTerminals
 	End Function
 
     Public Function GetTerminalNo(ByRef NodeId As String, ByRef lngBranchCode As Integer, Optional ByVal intUserCode As Integer = 0, Optional ByVal blnFromPageLoad As Boolean = False, Optional ByVal intBranchcode As Integer = 0) As Short
-        Dim cmdTemp As New OleDbCommand
         Dim sSQL As String
         Dim sValue As Object
         Dim rs As New DataTable
@@ -157,7 +156,7 @@ Public Class dTerminals
     End Function
 
     Public Function CountTotalTerminals() As Short
-        Dim cmd As New OleDbCommand
+        Dim cmd As Common.DbCommand = getConnObj().CreateCommand
         Try
             With cmd
                 .Connection = getConnObj()

@@ -23,6 +23,8 @@ Public Class CashJobTests
         SetPassingLimit(9, 100000D)
         Dim terminal As Short
         Dim teller As Integer = OpenTeller("j08cash", terminal)
+        ' Under Mono an OleDb object left to the collector ends the client process.
+        GC.Collect() : GC.WaitForPendingFinalizers()
         Dim drawer As New bCashier With {.UserId = teller, .TellerCurrency = "INR"}
         Assert.True(drawer.IsValidCashier(1, terminal, EnumClass.eReceiptPayment.AcToAcReceipt, False, "INR"), drawer.ErrorStr)
         Assert.Equal(teller, drawer.TCashierNumber)
