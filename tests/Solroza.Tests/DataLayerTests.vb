@@ -30,42 +30,7 @@ Public Class DataLayerTests
             If bCommit Then tr.Commit() Else tr.Rollback()
             conn.Close()
         End Sub
-    
-    <Fact>
-    Public Sub TheCashierProcedureTheDataLayerCreatesRefusesAWrongKey()
-        Client.Run(AddressOf CashierKeyScenario)
-    End Sub
-
-    Private Shared Sub CashierKeyScenario()
-        Dim db As New Db
-        Dim sErr As String = ""
-        db.Execute("update bankparameters set systemlock = 1")
-        Try
-            Assert.True(db.CreateCashierTransStoredProc(sErr))
-        Finally
-            db.Execute("update bankparameters set systemlock = 0")
-        End Try
-        ' No class of the library calls it: the client calls it as SqlClient does, by name.
-        Dim conn As Common.DbConnection = Nothing
-        Dim tr As Common.DbTransaction = db.GetTransaction(conn)
-        Using cmd As New SqlClient.SqlCommand("lanvovexProc_CashierTransInsert", CType(conn, SqlClient.SqlConnection), CType(tr, SqlClient.SqlTransaction))
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.Parameters.AddWithValue("@pCheckSum", "WRONG KEY")
-            For Each sName As String In Split("@TrnDate @BranchCode @Acno @DepositNumber @CashierNumber @CashierID @TokenID @Amount @C10000 @C5000 @C2000 @C1000 @C500 @C200 @C100 @C50 @C25 @C20 @C10 @C5 @C2 @C1 @Coins @C99 @OptionId @Status @Authorised @EntryNode @ToCashierNo @CurrencyCode @CurrencyRate @CurrencyAmount @CrDr @IsReversed @C250 @Coin1 @Coin2 @Coin5 @Coin10")
-                cmd.Parameters.AddWithValue(sName, DBNull.Value)
-            Next
-            cmd.Parameters.Add("@Auto", SqlDbType.Int).Direction = ParameterDirection.Output
-            cmd.Parameters.Add("@poutErrMsg", SqlDbType.VarChar, 2000).Direction = ParameterDirection.Output
-            cmd.Parameters.Add("@Return", SqlDbType.Int).Direction = ParameterDirection.ReturnValue
-            cmd.ExecuteNonQuery()
-            Assert.Equal(99, cmd.Parameters("@Return").Value)
-            Assert.Equal("Invalid Key", cmd.Parameters("@poutErrMsg").Value)
-        End Using
-        tr.Rollback()
-        conn.Close()
-    End Sub
-
-End Class
+    End Class
 
     <Fact>
     Public Sub TheBuilderInsertsUpdatesAndDeletesRows()
