@@ -261,8 +261,9 @@ Partial Public Module Rewrite
         End Select
     End Function
 
-    ''' <summary>ORDER BY items sort NULLs first when ascending, as SQL Server does. After a UNION, a
-    ''' table-qualified item names the result column (SQL Server takes it from the first select).</summary>
+    ''' <summary>ORDER BY items sort NULLs first when ascending, as SQL Server does. After a UNION, an item
+    ''' that is a qualified name or an expression of the first select names that select's column (its
+    ''' alias); another qualified item names the result column of its own name.</summary>
     Private Sub OrderBy(ByVal l As List(Of Tok))
         Dim i = 0, afterSet = False
         While i + 1 < l.Count
@@ -271,9 +272,18 @@ Partial Public Module Rewrite
                 Dim a = i + 2, e = a
                 While e < l.Count AndAlso Not l(e).Is("UNION", "EXCEPT", "INTERSECT", "FOR", "OPTION") AndAlso Not (l(e).K = TT.R AndAlso l(e).U.StartsWith("LIMIT")) : e += 1 : End While
                 Dim items = Split(l, a, e)
+                Dim named = If(afterSet, FirstSelectAliases(l), Nothing)
                 For Each it In items
                     If it.Count = 0 Then Continue For
-                    If afterSet AndAlso it.Count >= 3 AndAlso it(0).IsName() AndAlso it(1).T = "." AndAlso it(2).IsName() Then it.RemoveRange(0, 2)
+                    If afterSet Then
+                        Dim n = If(it(it.Count - 1).Is("ASC", "DESC"), it.Count - 1, it.Count)
+                        Dim al As Tok = Nothing
+                        If named.TryGetValue(Emit(it.GetRange(0, n)).ToUpperInvariant(), al) Then
+                            it.RemoveRange(0, n) : it.Insert(0, al)
+                        ElseIf it.Count >= 3 AndAlso it(0).IsName() AndAlso it(1).T = "." AndAlso it(2).IsName() Then
+                            it.RemoveRange(0, 2)
+                        End If
+                    End If
                     it.Add(Raw(If(it(it.Count - 1).Is("DESC"), "NULLS LAST", "NULLS FIRST")))
                 Next
                 Dim nl = Join(items)
@@ -284,6 +294,28 @@ Partial Public Module Rewrite
             End If
         End While
     End Sub
+
+    ''' <summary>The first select's aliased items: expression text (upper case) -> alias, the first one kept.</summary>
+    Private Function FirstSelectAliases(ByVal l As List(Of Tok)) As Dictionary(Of String, Tok)
+        Dim r As New Dictionary(Of String, Tok)
+        Dim s = Find(l, 0, "SELECT")
+        If s < 0 Then Return r
+        Dim p = s + 1
+        If p < l.Count AndAlso l(p).Is("DISTINCT", "ALL") Then p += 1
+        Dim le = p
+        While le < l.Count AndAlso Not l(le).Is(ClauseEnd) : le += 1 : End While
+        For Each it In Split(l, p, le)
+            Dim x = it.Count - 1
+            If x < 1 OrElse Not (it(x).IsName() OrElse it(x).K = TT.R) Then Continue For
+            Dim hasAs = it(x - 1).Is("AS")
+            If Not hasAs AndAlso it(x - 1).K = TT.O Then Continue For   ' a.b, x + y: no alias
+            Dim ex = it.GetRange(0, If(hasAs, x - 1, x))
+            If ex.Count = 0 Then Continue For
+            Dim k = Emit(ex).ToUpperInvariant()
+            If Not r.ContainsKey(k) Then r(k) = it(x)
+        Next
+        Return r
+    End Function
 
     Private ReadOnly Bound() As String = {",", "=", "<>", "<", ">", "<=", ">=", "*=", "=*", "AND", "OR", "NOT", "WHERE", "ON", "WHEN", "THEN", "ELSE",
         "HAVING", "SET", "SELECT", "CASE", "IF", "WHILE", "RETURN", "BETWEEN", "IS", "IN", "LIKE", "ILIKE", "EXISTS", "BY", "VALUES"}
