@@ -195,6 +195,13 @@ Partial Public Class bDailyTransactions
                 UpdatePassingTrnIndicators(SaveMode)
                 UpdateLoanIntDetails(SaveMode)
                 blnReturn = UpdateAccounts(SaveMode)
+                ' An entered voucher of a non-asset account, once passed, gets its passbook line where the
+                ' branch prints passbooks for the type, as uDailyTransactions writes it on its pass (the
+                ' insert procedure writes it for an entry inserted already passed).
+                If blnReturn AndAlso SaveMode = DataUpdateEnum.Update AndAlso TrnProcessType = TransProcessEnum.Authorisation AndAlso myAccount.BaseType <> BaseTypeEnum.Assets _
+                    AndAlso mvarTrnType < TransactionTypeEnum.FDIXO AndAlso IsPassbookPrintingAllow(mvarBranchCode, myAccount.AcType, mvarCurrencyCode) Then
+                    MakeEntryInTrnPassBook()
+                End If
             End If
             Return blnReturn
         Catch ex As Exception

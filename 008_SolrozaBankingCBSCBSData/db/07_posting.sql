@@ -207,14 +207,16 @@ CREATE TABLE PointerTransactions (
 )
 GO
 
--- Pass-book queue: one row per passed customer voucher (vstlProc_DailyTransInsert, Type < 27).
+-- Pass-book queue: one row per passed customer voucher (vstlProc_DailyTransInsert, Type < 27;
+-- bDailyTransactions' pass); bTrnPassBook saves a row by its voucher (Auto, TrnDate, BranchCode).
 CREATE TABLE TrnPassBook (
-  Auto int,
-  TrnDate datetime,
-  BranchCode int,
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
   Acno numeric(18,0),
   DepositNumber smallint,
-  Printed tinyint
+  Printed tinyint,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
 )
 GO
 -- Cheques paid by a passed debit voucher (vstlProc_DailyTransInsert).
