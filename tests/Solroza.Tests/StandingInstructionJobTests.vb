@@ -52,6 +52,10 @@ Public Class StandingInstructionJobTests
             If funds > 0 Then
                 Assert.Equal(funds - 100D, Balance(sb))
                 Assert.Equal(WorkingDate, CDate(back.LastExecutedOn))
+                ' The RD's credit is the recurring deposit's recovery voucher (its scheme nature R read for the deposit base type).
+                Dim leg As DataRow = Rows("select vouchertype, amount from dailytransactions where acno=" & rd).Rows(0)
+                Assert.Equal(CInt(EnumClass.VoucherTypesEnum.DEPOSITRECOVERY), CInt(leg("vouchertype")))
+                Assert.Equal(100D, CDec(leg("amount")))
                 Assert.Equal(0, alerts.Rows.Count)
             Else
                 Assert.Equal(0D, Balance(sb))
