@@ -90,8 +90,9 @@ Partial Public Class bFDInterest
                     'provision due date must be less or equal maturity date
                     If CDate(.ProvisionDueDate) > CDate(.MaturityDate) Then .ProvisionDueDate = .MaturityDate
                 ElseIf pApplyOrProv = 2 Then 'Interest Provision
-                    ' Provision changes the record only when called from day begin. Otherwise
-                    ' only the bank-nature check below runs.
+                    ' From day begin the provision is folded into the totals; otherwise only
+                    ' the pending provision is stored (InterestProvision), which the next run
+                    ' reverses.
                     If vblnIsCalledFromDayBegin Then
                         .InterestAmount += pIntAmt
                         .ProvisionDate = PDate
@@ -140,6 +141,8 @@ Partial Public Class bFDInterest
 
                         ' Keeps the due date from passing maturity.
                         If CDate(.ProvisionDueDate) > CDate(.MaturityDate) Then .ProvisionDueDate = .MaturityDate
+                    Else
+                        .InterestProvision = pIntAmt
                     End If
 
                     ' Overwritten with this call's amount rather than added to. It is set

@@ -178,6 +178,14 @@ Public Class DepositJobTests
         Assert.Equal(205D, provided(fds(1)))
         Assert.False(provided.ContainsKey(fds(0)))
         Assert.Equal(payable + provided.Values.Sum(), Balance(PayableHead, True))
+        ' The provision is kept on the deposit row, so a second run for the same date reverses it and provides nothing new.
+        Dim prov As New bDepositMaster
+        Assert.True(prov.GetRecord(fds(1), 1))
+        Assert.Equal(205D, prov.InterestProvision)
+        payable = Balance(PayableHead, True)
+        run.CalculateInt()
+        Assert.Equal(205D, provided(fds(1)))
+        Assert.Equal(payable, Balance(PayableHead, True))
         Dim early As New bDepositMaster
         Assert.True(early.GetRecord(fds(1), 1))
         Assert.True(early.IsPreMature)
