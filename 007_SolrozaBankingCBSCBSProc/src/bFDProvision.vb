@@ -746,6 +746,10 @@ Public Class bFDProvision
 
 
             Next
+            ' The account's interest and tax go into the branch totals CalculateInt posts
+            ' (PostBankAggEntries: Dr interest paid, Cr TDS payable).
+            vCurBrIntAmt = vCurBrIntAmt + TotFiscalAmt
+            vCurBrTaxTotal = vCurBrTaxTotal + TotalTDS
 
             Return Nothing
         Catch ex As Exception

@@ -117,9 +117,11 @@ GO
 
 -- A term deposit scheme on which TDS is calculated (no job enters account types): base type 6 is the
 -- one bTDSExemption.IsValidForExemption looks for among a customer's accounts.
--- Its scheme nature is fixed deposit, as bFDProvision.ApplyIntForAc looks for before applying interest.
-INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS, SchemeNature) VALUES
-  (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1, 'F')
+-- Its scheme nature is fixed deposit, as bFDProvision.ApplyIntForAc looks for before applying interest;
+-- the interest run's branch totals go to its interest paid head 9999001002401 and TDS payable head
+-- 9999001002402 (heads the J24 test opens).
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS, SchemeNature, InterestPaidAccount, TDSPayableGLAccount) VALUES
+  (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1, 'F', 9999001002401, 9999001002402)
 GO
 
 -- Income tax codes (bIncomeTax): a code's rate and yearly interest limit, read for a customer's ITCode.

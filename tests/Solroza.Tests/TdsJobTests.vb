@@ -13,6 +13,7 @@ Public Class TdsJobTests
     Private Const Br As Integer = 1024
     Private Const DepositType As Short = 24
     Private Const TaxCode As Short = 24
+    Private Const PaidHead As Double = 9999001002401
 
     <Fact>
     Public Sub TdsIsDueAboveTheLimitUntilTheCustomerIsExempted()
@@ -52,21 +53,32 @@ Public Class TdsJobTests
         Assert.False(interest.IsTDSApplicable(fd, 12000D, rate))
         Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
 
-        ' A year's interest applied on a deposit of 100000 at 12% of each (bFDProvision): 12000 is over
-        ' the income tax code's limit, so 1200 of TDS is debited (CrDr 6) to the second depositor; the
-        ' exempted first one gets the interest whole, credited (CrDr 3) as to the other.
+        ' A year's interest applied by the branch's interest run (bFDProvision.CalculateInt, cumulative deposits
+        ' through ApplyIntForAc) on a deposit of 100000 at 12% of each: 12000 is over the income tax code's limit,
+        ' so 1200 of TDS is debited (CrDr 6) to the second depositor; the exempted first one gets the interest
+        ' whole, credited (CrDr 3) as to the other. The branch's totals of the run go to the scheme's heads:
+        ' Dr interest paid, Cr TDS payable.
         IncomeTaxCode()
+        OpenHead(PaidHead, "J24 FD INTEREST PAID", Br)
+        OpenHead(PaidHead + 1, "J24 TDS PAYABLE", Br)
         For Each ac As Double In {small, fd}
             Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = ac, .Scheme = DepositType, .DepositAmount = 100000D,
                 .DepositDate = WorkingDate.AddYears(-1), .DateOfDeposit = WorkingDate.AddYears(-1), .PeriodMonth = 24, .InterestRate = 12D,
-                .MaturityDate = WorkingDate.AddYears(1), .InterestIndicator = 2, .InterestFrequency = 4, .MaturityAmount = 124000D,
+                .MaturityDate = WorkingDate.AddYears(1), .InterestIndicator = 1, .InterestFrequency = 4, .MaturityAmount = 124000D,
                 .Status = EnumClass.AccountStatusEnum.OpenAccount}
             Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Dim apply As New bFDProvision With {.IntDate = WorkingDate, .PartyEffect = True, .Operator_Renamed = 1}
-            apply.ApplyIntForAc(ac, Br)
         Next
+        Dim last As Integer = CInt(Rows("select max(auto) from dailytransactions").Rows(0)(0))
+        Dim run As New bFDProvision With {.IntDate = WorkingDate, .WorkingDate = WorkingDate, .PartyEffect = True, .Operator_Renamed = 1,
+            .FromAcType = DepositType, .ToAcType = DepositType, .FromBranchCode = Br, .ToBranchCode = Br}
+        run.CalculateInt()
         Assert.Equal({"3|12000.0000| Interest Receive ", "6|1200.0000| TDS Deduction "}, Vouchers(small))
         Assert.Equal({"3|12000.0000| Interest Receive "}, Vouchers(fd))
+        ' (The run also applies a year again on the deposits earlier runs of this test left.)
+        Dim applied As DataTable = Rows("select crdr, sum(amount) from dailytransactions where auto > " & last & " and acno in (select acno from accounts where actype = " & DepositType & ") group by crdr")
+        Dim credited As Decimal = CDec(applied.Select("crdr = 3")(0)(1)), tax As Decimal = CDec(applied.Select("crdr = 6")(0)(1))
+        Assert.Equal({"6|" & credited.ToString("0.0000")}, Legs(PaidHead, last))
+        Assert.Equal({"3|" & tax.ToString("0.0000")}, Legs(PaidHead + 1, last))
     End Sub
 
     ' Income tax code 24: 10% above 10000 a year (bIncomeTax), entered once.
@@ -80,6 +92,12 @@ Public Class TdsJobTests
     Private Shared Function Vouchers(ByVal acno As Double) As String()
         Return (From r As DataRow In Rows("select crdr, amount, particulars from dailytransactions where acno = " & acno & " order by auto").Rows
                 Select CInt(r(0)) & "|" & CDec(r(1)).ToString("0.0000") & "|" & CStr(r(2))).ToArray()
+    End Function
+
+    ' The nonzero legs (nature|amount) a run after voucher 'last' posted to a head.
+    Private Shared Function Legs(ByVal head As Double, ByVal last As Integer) As String()
+        Return (From r As DataRow In Rows("select crdr, amount from dailytransactions where amount <> 0 and auto > " & last & " and acno = " & head).Rows
+                Select CInt(r(0)) & "|" & CDec(r(1)).ToString("0.0000")).ToArray()
     End Function
 
     ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
