@@ -1426,8 +1426,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum CardProdStatusEnum
-        cpsFinalStage
-        cpsSingleStage
+        cpsFinalStage = 100
+        cpsSingleStage = 1
     End Enum
 
     Public Enum CardProductionStatus

@@ -38,6 +38,10 @@ Public Class CardJobTests
             Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate))
             req.Authorised = 1 : req.Supervisor = checker : req.AuthoNode = 3 : req.AuthorisedTime = WorkingDate
             Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            ' The authorised new-card request goes into the file for the card bureau.
+            Dim file As DataTable = New bCustomerCardRequest().GetListForFileGenerate(1, WorkingDate, WorkingDate, cust, cust, req.Auto_Renamed, req.Auto_Renamed, 0)
+            Assert.Equal(1, file.Rows.Count)
+            Assert.Equal(CDbl(acno), CDbl(file.Rows(0)("AcNo")))
 
             ' The bureau's answer names the card; passing it issues the card on the account.
             Dim cardNo As Decimal = 4000000000000000D + acno
