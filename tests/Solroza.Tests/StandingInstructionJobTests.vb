@@ -7,12 +7,13 @@ Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
 ' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
 ' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered,
 ' passed by the checker and executed for their due date (bStandingInstruction.siExecute): from an SB account
-' with 1000 the 100 is posted, from one without funds an alert is logged; both move on a month; a sweep
+' with 1000 the 100 is posted (as the RD's recovery, its instalment paid on the deposit row of the RD kept at
+' another branch), from one without funds an alert is logged; both move on a month; a sweep
 ' from one SB account into another entered and passed; an SB account's flexi link to an FD account activated.
 Public Class StandingInstructionJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
-    Private Const Br As Integer = DailyDepositJobTests.Br
+    Private Const Br As Integer = DailyDepositJobTests.Br, RdBr As Integer = 1015
 
     <Fact>
     Public Sub MonthlyInstructionsFromSBToRDAreEnteredAndPassed()
@@ -29,8 +30,10 @@ Public Class StandingInstructionJobTests
         bad.ExpiryDate = Nothing
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1344") & "|", bad.ErrorStr)
+        FourDigitBranch(RdBr, "J15 BRANCH")
         For Each funds As Decimal In {1000D, 0D}
-            Dim sb As Double = OpenAccountAt(Br, "LATA NAIR", 10, cust, Checker(), True), rd As Double = OpenRD(cust)
+            ' The funded instruction pays into an RD kept at another branch.
+            Dim sb As Double = OpenAccountAt(Br, "LATA NAIR", 10, cust, Checker(), True), rd As Double = OpenRD(cust, If(funds > 0, RdBr, Br))
             If funds > 0 Then GovernmentJobTests.Transfer(Br, DepositJobTests.FundsHead, sb, funds, "J15 FUNDS")
             Dim si As SI = NewSI(sb, rd)
             Assert.True(si.IsValid(), si.ErrorStr)
@@ -52,10 +55,15 @@ Public Class StandingInstructionJobTests
             If funds > 0 Then
                 Assert.Equal(funds - 100D, Balance(sb))
                 Assert.Equal(WorkingDate, CDate(back.LastExecutedOn))
-                ' The RD's credit is the recurring deposit's recovery voucher (its scheme nature R read for the deposit base type).
+                ' The RD's credit is the recurring deposit's recovery voucher (its scheme nature R read for the deposit
+                ' base type), and the RD of the other branch has its instalment paid on its deposit row.
                 Dim leg As DataRow = Rows("select vouchertype, amount from dailytransactions where acno=" & rd).Rows(0)
                 Assert.Equal(CInt(EnumClass.VoucherTypesEnum.DEPOSITRECOVERY), CInt(leg("vouchertype")))
                 Assert.Equal(100D, CDec(leg("amount")))
+                Dim dm As New bDepositMaster
+                Assert.True(dm.GetRecord(rd, 1))
+                Assert.Equal(100D, dm.DepositAmount)
+                Assert.Equal(1S, dm.PaidInstallment)
                 Assert.Equal(0, alerts.Rows.Count)
             Else
                 Assert.Equal(0D, Balance(sb))
@@ -141,10 +149,10 @@ Public Class StandingInstructionJobTests
             .ExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1, .DebitParticulars = "TO RD", .CreditParticulars = "FROM SB"}
     End Function
 
-    ' An RD account (type 25) of 100 a month for 12 months, with its deposit row.
-    Private Shared Function OpenRD(ByVal custNo As Integer) As Double
-        Dim acno As Double = OpenAccountAt(Br, "LATA NAIR", 25, custNo, Checker(), True)
-        Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = acno, .Scheme = 25, .DepositDate = WorkingDate, .DateOfDeposit = WorkingDate,
+    ' An RD account (type 25) of 100 a month for 12 months at the branch, with its deposit row.
+    Private Shared Function OpenRD(ByVal custNo As Integer, Optional ByVal branch As Integer = Br) As Double
+        Dim acno As Double = OpenAccountAt(branch, "LATA NAIR", 25, custNo, Checker(), True)
+        Dim dm As New bDepositMaster With {.BranchCode = branch, .Acno = acno, .Scheme = 25, .DepositDate = WorkingDate, .DateOfDeposit = WorkingDate,
             .PeriodMonth = 12, .InstallmentFrequency = 1, .InstallmentAmount = 100D, .MaturityDate = WorkingDate.AddMonths(12),
             .Status = EnumClass.AccountStatusEnum.OpenAccount}
         Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
