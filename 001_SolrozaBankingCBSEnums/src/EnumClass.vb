@@ -1052,8 +1052,8 @@ Public Class EnumClass
         bstProfitAndLoss
         bstLockerSecurityAccount
         bstCashCredit
-        Borrowings
-        BranchCash
+        Borrowings = 6
+        BranchCash = 55
         LoanAccounts = 5
         LoansAndAdvances = 57
         GLPL
@@ -1426,8 +1426,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum CardProdStatusEnum
-        cpsFinalStage
-        cpsSingleStage
+        cpsFinalStage = 100
+        cpsSingleStage = 1
     End Enum
 
     Public Enum CardProductionStatus
