@@ -1052,8 +1052,8 @@ Public Class EnumClass
         bstProfitAndLoss
         bstLockerSecurityAccount
         bstCashCredit
-        Borrowings = 6
-        BranchCash = 55
+        Borrowings
+        BranchCash
         LoanAccounts = 5
         LoansAndAdvances = 57
         GLPL

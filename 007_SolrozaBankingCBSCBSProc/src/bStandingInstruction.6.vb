@@ -97,7 +97,7 @@ Partial Public Class bStandingInstruction
                 ' A debit from Borrowings must be scheme nature "D", deposit number 1 and not
                 ' closed. If the deposit is lien-marked, the lien list must also hold a row for
                 ' this SI's credit account.
-                If drbase = EnumClass.BaseTypeEnum.Borrowings Then
+                If drbase = EnumClass.BaseTypeEnum.Deposit Then
                     cnt = 1
                     objDailyTransactions.Accounts.IsForPartWith = True
 
@@ -125,7 +125,7 @@ Partial Public Class bStandingInstruction
                 ' A closed debit account falls through to EndLoop with no message, so it raises no
                 ' alert and keeps its due date.
                 If objDailyTransactions.Accounts.Status <> EnumClass.AccountStatusEnum.AccountClosed Then
-                    If drbase = EnumClass.BaseTypeEnum.Borrowings Then
+                    If drbase = EnumClass.BaseTypeEnum.Deposit Then
                         ' The deposit balance available for debit is DepositAmount minus
                         ' PartWithdrawal minus PenalAmount. Example: 10,000 - 2,000 - 150 = 7,850.
                         sngSubResult = objDailyTransactions.Accounts.DepositMaster.DepositAmount - objDailyTransactions.Accounts.DepositMaster.PartWithdrawal - objDailyTransactions.Accounts.DepositMaster.PenalAmount
@@ -238,7 +238,7 @@ Partial Public Class bStandingInstruction
                                     ' BaseTypeEnum. Every base type numbered at or below
                                     ' Borrowings is loaded through Accounts here, so reordering
                                     ' the enum changes this routing.
-                                    If Crbase <= EnumClass.BaseTypeEnum.Borrowings Then
+                                    If Crbase <= EnumClass.BaseTypeEnum.Deposit Then
                                         '   Get the Deposit Number
 
                                         If objDailyTransactions.Accounts.GetRecord(oRow("CreditAcno"), oRow("DepositNumber"), 0, 0, True, True) Then
@@ -254,7 +254,7 @@ Partial Public Class bStandingInstruction
                                                 GoTo EndLoop
                                             End If
                                             '   Check for already matured from Deposit
-                                            If Crbase = EnumClass.BaseTypeEnum.Borrowings Then
+                                            If Crbase = EnumClass.BaseTypeEnum.Deposit Then
                                                 If objDailyTransactions.Accounts.DepositMaster.Status = EnumClass.DepositStatusEnum.Paid Then
                                                     msgSB.Append("Credit Deposit " & objDailyTransactions.Accounts.AcNo & "/" & objDailyTransactions.Accounts.DepositMaster.DepositNumber & " is Closed.")
                                                     GoTo EndLoop
@@ -380,7 +380,7 @@ Partial Public Class bStandingInstruction
                             ' Accounts is reloaded with the debit account because the credit-side
                             ' checks above left the credit account loaded in it.
                             If objDailyTransactions.Accounts.GetRecord(oRow("DebitAcno"), cnt, 0, 0, True, True) Then
-                                If drbase = EnumClass.BaseTypeEnum.Borrowings And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
+                                If drbase = EnumClass.BaseTypeEnum.Deposit And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DEPOSITPAYMENT
                                 Else
                                     objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
@@ -397,7 +397,7 @@ Partial Public Class bStandingInstruction
                                 objDailyTransactions.Particulars = "SI No : " & oRow("Code") & " " & oRow("DebitParticulars")
                                 objDailyTransactions.CurrencyCode = objDailyTransactions.Accounts.CurrencyCode
                                 objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
-                                If drbase = EnumClass.BaseTypeEnum.Borrowings And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
+                                If drbase = EnumClass.BaseTypeEnum.Deposit And objDailyTransactions.Accounts.AccountType.SchemeNature = "D" Then
                                     ' The deposit master is re-read after the insert to decide
                                     ' between the overdue and the normal deposit save.
                                     objDailyTransactions.Accounts.DepositMaster.GetRecord(CDbl(oRow("DebitAcno")), cnt, 0, Nothing, 0, 0)
@@ -412,7 +412,7 @@ Partial Public Class bStandingInstruction
                             RaiseEvent StandingInstructionsEvent(strEventMsg)
                             Select Case oRow("CreditTO")
                                 Case EnumDebitTo.Account, EnumDebitTo.IIFTSB
-                                    If Crbase <= EnumClass.BaseTypeEnum.Borrowings Then
+                                    If Crbase <= EnumClass.BaseTypeEnum.Deposit Then
 
                                         If objDailyTransactions.Accounts.GetRecord(oRow("CreditAcno"), oRow("DepositNumber"), 0, 0, True, True) Then
                                             objDailyTransactions.Amount = sngSiAmount
@@ -429,7 +429,7 @@ Partial Public Class bStandingInstruction
                                             ' For a deposit credit, VoucherType keeps the debit
                                             ' leg's value unless the scheme is "R", which sets
                                             ' DEPOSITRECOVERY below.
-                                            If Crbase = EnumClass.BaseTypeEnum.Borrowings Then
+                                            If Crbase = EnumClass.BaseTypeEnum.Deposit Then
                                                 ddDepositSchemeNature = objDailyTransactions.Accounts.AccountType.SchemeNature
                                             ElseIf Crbase = EnumClass.BaseTypeEnum.LoanAccounts Then
                                                 objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PAYMENTTOACCOUNT
@@ -480,7 +480,7 @@ Partial Public Class bStandingInstruction
                                             End If
 
 
-                                            If Crbase = EnumClass.BaseTypeEnum.Borrowings And ddDepositSchemeNature = "R" Then
+                                            If Crbase = EnumClass.BaseTypeEnum.Deposit And ddDepositSchemeNature = "R" Then
                                                 objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DEPOSITRECOVERY
                                             End If
 
@@ -529,13 +529,13 @@ Partial Public Class bStandingInstruction
                                             ' Recurring-deposit recoveries skip the deposit
                                             ' transaction save. Every other deposit credit makes
                                             ' it.
-                                            If Crbase = EnumClass.BaseTypeEnum.Borrowings And objDailyTransactions.VoucherType <> EnumClass.VoucherTypesEnum.DEPOSITRECOVERY Then
+                                            If Crbase = EnumClass.BaseTypeEnum.Deposit And objDailyTransactions.VoucherType <> EnumClass.VoucherTypesEnum.DEPOSITRECOVERY Then
                                                 objDailyTransactions.SaveDepositTransaction(0, False, 0)
                                             End If
 
                                             ' Deposit Amount Updation
 
-                                            If Crbase = EnumClass.BaseTypeEnum.Borrowings And ddDepositSchemeNature = "R" And gBranchCode(CDbl(oRow("CreditAcno"))) <> oRow("BranchCode") Then
+                                            If Crbase = EnumClass.BaseTypeEnum.Deposit And ddDepositSchemeNature = "R" And gBranchCode(CDbl(oRow("CreditAcno"))) <> oRow("BranchCode") Then
                                                 objMaster = New bDepositMaster
                                                 If objMaster.GetRecord(CDbl(oRow("CreditAcno")), oRow("DepositNumber"), 0, Nothing, 0, 0) Then
                                                     objMaster.DepositAmount = objMaster.DepositAmount + sngSiAmount
@@ -758,13 +758,13 @@ Partial Public Class bStandingInstruction
                                         ' strSchNature was captured when the debit account was
                                         ' first read, and Accounts has been reloaded several times
                                         ' since.
-                                        If drbase = EnumClass.BaseTypeEnum.Borrowings AndAlso strSchNature = "D" Then
+                                        If drbase = EnumClass.BaseTypeEnum.Deposit AndAlso strSchNature = "D" Then
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.DEPOSITPAYMENT
                                         Else
                                             objDailyTransactions.VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher
                                         End If
                                         objDailyTransactions.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
-                                        If drbase = EnumClass.BaseTypeEnum.Borrowings AndAlso strSchNature = "D" Then
+                                        If drbase = EnumClass.BaseTypeEnum.Deposit AndAlso strSchNature = "D" Then
                                             objDailyTransactions.Accounts.DepositMaster.GetRecord(CDbl(oRow("DebitAcno")), cnt, 0, Nothing, 0, 0)
                                             objDailyTransactions.SaveDepositTransaction(0, False, 0)
                                         End If
