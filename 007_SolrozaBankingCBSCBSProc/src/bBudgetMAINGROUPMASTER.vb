@@ -205,9 +205,9 @@ Partial Public Class bBUDGETMAINGROUPMASTER
             End If
 
             FillRs()
+            If Val(rsMain.Rows(0).Item("Code") & "") = 0 Then rsMain.Rows(0).Item("Code") = GetNextAutoNo()
 
             blnResult = objData.InsertUpdateRecord(rsMain)
-            If Not Val(rsMain.Rows(0).Item("Code") & "") = 0 Then rsMain.Rows(0).Item("Code") = GetNextAutoNo()
             ' code is reloaded from the row after the save, so the property and the Add
             ' history entry carry the value the row holds.
             code = rsMain.Rows(0).Item("Code")

@@ -251,3 +251,103 @@ IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
   PRIMARY KEY (Acno, DepositNumber, TrnDate)
 )
 GO
+
+-- Budget main groups (bBUDGETMAINGROUPMASTER): the client numbers Code (GetNextAutoNo); Status 9 = deleted.
+IF OBJECT_ID('BudgetMainGroupMaster') IS NULL
+CREATE TABLE BudgetMainGroupMaster (
+  Code int NOT NULL,
+  MainGroupNAME varchar(100),
+  Opr smallint,
+  Status smallint,
+  EntryDate datetime,
+  PRIMARY KEY (Code)
+)
+GO
+-- The GL heads booked against a budget head (bBudgetAccounts); Status 9 = left out.
+IF OBJECT_ID('BudgetAccounts') IS NULL
+CREATE TABLE BudgetAccounts (
+  BudgetId int NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  Status smallint,
+  PRIMARY KEY (BudgetId, AcNo)
+)
+GO
+-- A budget detail's split into halves, quarters and months (bBudgetAppropriation); FillRs leaves
+-- AppropriationId to the server when it is 0.
+IF OBJECT_ID('BudgetAppropriation') IS NULL
+CREATE TABLE BudgetAppropriation (
+  AppropriationId int IDENTITY(1,1) NOT NULL,
+  BudgetDetailId int,
+  FirstHalf money,
+  SecondHalf money,
+  FirstQuarter money,
+  SecondQuarter money,
+  ThirdQuarter money,
+  FourthQuarter money,
+  FirstMonth money,
+  SecondMonth money,
+  ThirdMonth money,
+  ForthMonth money,
+  FifthMonth money,
+  SixthMonth money,
+  SeventhMonth money,
+  EighthMonth money,
+  NinthMonth money,
+  TenthMonth money,
+  EleventhMonth money,
+  TwelfthMonth money,
+  Opr smallint,
+  Spr smallint,
+  Status smallint,
+  Authorised smallint,
+  EntryDate datetime,
+  PRIMARY KEY (AppropriationId)
+)
+GO
+-- A GL head's budget for a branch and year (bBudget), its monthly split (bBudgetData) and the
+-- year's allocation and actuals (bYearwiseBudget).
+IF OBJECT_ID('Budget') IS NULL
+CREATE TABLE Budget (
+  AcNo numeric(18,0) NOT NULL,
+  BranchCode int NOT NULL,
+  FinancialYear int NOT NULL,
+  Freq smallint,
+  Balance money,
+  Particulars varchar(255),
+  Status int,
+  EntryOpr int,
+  EntryTime datetime,
+  PRIMARY KEY (AcNo, BranchCode, FinancialYear)
+)
+GO
+IF OBJECT_ID('BudgetData') IS NULL
+CREATE TABLE BudgetData (
+  AcNo numeric(18,0) NOT NULL,
+  BranchCode int NOT NULL,
+  FinancialYear int NOT NULL,
+  MonthNo smallint NOT NULL,
+  Percentage numeric(18,2),
+  ABSAmount money,
+  Formula varchar(255),
+  BudgetAmount money,
+  PRIMARY KEY (AcNo, BranchCode, FinancialYear, MonthNo)
+)
+GO
+IF OBJECT_ID('BudgetYearWise') IS NULL
+CREATE TABLE BudgetYearWise (
+  BranchCode int NOT NULL,
+  FinancialYear int NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  AllocatedAmt money,
+  ActualAmount money,
+  AmtForNextMonth money,
+  TotalAmount money,
+  EntryOpr int,
+  EntryNode int,
+  EntryTime datetime,
+  Status int,
+  CorrOpr int,
+  CorrNode int,
+  PRIMARY KEY (BranchCode, FinancialYear, AcNo)
+)
+GO

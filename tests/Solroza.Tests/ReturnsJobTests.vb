@@ -12,6 +12,22 @@ Public Class ReturnsJobTests
     End Sub
 
     Private Shared Sub BudgetScenario()
+        ' A main group, numbered by the server, in the list of main groups.
+        Dim main As New bBUDGETMAINGROUPMASTER With {.MainGroupNAME = "EXPENDITURE", .Opr = 1, .EntryDate = #12/14/2026#}
+        Dim mainCode As Integer = main.GetNextAutoNo()
+        Assert.True(main.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal("EXPENDITURE", New bBUDGETMAINGROUPMASTER().GetList(0).Select("Code = " & mainCode).Single()("MainGroupNAME"))
+
+        ' A GL head's yearly budget at branch 1, entered once and amended after.
+        Dim budget As New bBudget
+        Dim known As Boolean = budget.GetRecord(30000000001, 1, 2027)
+        budget.AcNo = 30000000001 : budget.BranchCode = 1 : budget.FinancialYear = 2027 : budget.Freq = 12
+        budget.Balance = 600000D : budget.Particulars = "RENT" : budget.EntryOpr = 1 : budget.EntryTime = #12/14/2026#
+        Assert.True(budget.InsertUpdateRecord(If(known, EnumClass.DataUpdateEnum.Update, EnumClass.DataUpdateEnum.Insert)))
+        Dim budgetBack As New bBudget
+        Assert.True(budgetBack.GetRecord(30000000001, 1, 2027))
+        Assert.Equal(600000D, budgetBack.Balance)
+
         ' A group numbered as the client shows it (GetNextAutoNo), the server numbering the row.
         Dim group As New bBudgetGroupMaster
         Dim groupId As Integer = group.GetNextAutoNo()
@@ -47,6 +63,15 @@ Public Class ReturnsJobTests
         Assert.Equal(500000D, CDec(back.NextYearEstimatedBudget))
         Assert.Equal("NEW BRANCH", back.IncreaseDecreaseReason)
         Assert.False(New bBudgetPraposal().GetRecord(2028, 1, heads(1)))
+
+        ' The electricity budget split into halves; the half-yearly view shows the split beside its head.
+        Dim split As New bBudgetAppropriation With {.BudgetDetailId = back.BudgetDetailId, .FirstHalf = 200000,
+                                                    .SecondHalf = 280000, .Opr = 1, .EntryDate = #12/14/2026#}
+        Assert.True(split.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim view As DataTable = New bBudgetPraposal().GetBudgetViewDate(2027, #4/1/2026#, 1, groupId, "H")
+        Dim viewRow As DataRow = view.Select("budgetid = " & heads(1)).Single()
+        Assert.Equal(200000D, CDec(viewRow("FirstHalf")))
+        Assert.Equal(280000D, CDec(viewRow("SecondHalf")))
 
         ' A deleted head leaves the group's list; the group itself leaves the list of groups.
         Call New bBudgetMaster().DeleteBudget(heads(0))
