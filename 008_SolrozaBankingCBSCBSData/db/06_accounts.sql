@@ -987,3 +987,14 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (3, 139, 'LogNumber', 0, 'LogNumber', 'AccountMaster', 1),
   (3, 140, 'ApplicationNumber', 0, 'ApplicationNumber', 'AccountMaster', 1)
 GO
+
+-- Account status names per language, read by the reports and account look-ups beside Accounts.Status
+-- (Code, Descr, LangId 'EN-US' or the UI culture); no class keeps them.
+IF OBJECT_ID('AccountStatus') IS NULL
+CREATE TABLE AccountStatus (
+  Code smallint NOT NULL,
+  Descr varchar(50),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
