@@ -358,21 +358,21 @@ Partial Public Class bIntApply
         Try
             Dim strSql As String = " Insert into ForwardIntTotal (Acno,IntApplyDate,IntNature,Amount,EffDate ) "
             strSql = strSql & " Select a.acno, a.DrInterestApplDate, " & 2 & " as IntNature, b.DrInterest, " & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & " +  a.IntGracePrd as EffDate " & _
-                     "  from accoumtmaster a, accounts b where  a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
+                     "  from accountmaster a, accounts b where  a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
                      CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' ) and DrInterest <> 0 "
             objdIntCalc.ExecCmd(strSql)
 
             'For Overdraft Changes as on 06.08.2008
             strSql = " Insert into ForwardInt (Acno,IntApplyDate,IntNature,Amount,EffDate ) "
             strSql = strSql & " Select a.acno, a.DrInterestApplDate, " & 3 & " as IntNature, b.PenalInterest, " & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & " +  a.IntGracePrd as EffDate " & _
-                     "  from accoumtmaster a, accounts b where a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
+                     "  from accountmaster a, accounts b where a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
                      CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' ) and a.PenalInterest <> 0 "
             objdIntCalc.ExecCmd(strSql)
 
 
             strSql = " Insert into ForwardInt (Acno,IntApplyDate,IntNature,Amount,EffDate ) "
             strSql = strSql & " Select a.acno, a.CrInterestApplDate, " & 1 & " as IntNature, b.DrInterest, " & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "  as EffDate " & _
-                     " from accoumtmaster a, accounts b where a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
+                     " from accountmaster a, accounts b where a.acno = b.acno and a.DrInterestApplDate >= '" & CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' and (b.closingdate is null or b.closingdate >='" & _
                      CType(objdIntCalc, DataCommon).GetDateStringForSQL(ApplyDate, False) & "' ) and DrInterest <> 0 "
             objdIntCalc.ExecCmd(strSql)
         Catch ex As Exception

@@ -39,7 +39,7 @@ Partial Public Class bIntApply
             strSelectQuery = strSelectQuery & " Select Sum (d.DebitInt), Sum(d.CreditInt), " & _
                              "Sum(d.PenalInt), Sum(d.AgClgInt), " & _
                             "a.BranchCode , a.AcType , a.DrInterestApplDate " & _
-                            "  from accoumtmaster a, accounts b, accounttypeBranchParameteres c, " & _
+                            "  from accountmaster a, accounts b, accounttypeBranchParameters c, " & _
                             "LastIntProduct d where  a.acno = b.acno and " & _
                             "a.DrInterestApplDate >= '" & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' and (b.closingdate is null or b.closingdate >='" & _
                             cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' ) and " & _
@@ -185,7 +185,7 @@ ExitProc:
 
             ' The filter sums the same four components as the inserted amount, with nulls as 0. A
             ' zero total is never inserted, but a negative one is.
-            strSelectQuery = strSelectQuery & "  from accoumtmaster a, accounts b where  a.acno = b.acno and " & _
+            strSelectQuery = strSelectQuery & "  from accountmaster a, accounts b where  a.acno = b.acno and " & _
                   cDataCommon.GetIsNullForSQL() & "(a.IntGracePrd,0) > 0 and " & cDataCommon.GetIsNullForSQL() & "(b.DrInterest,0) + " & cDataCommon.GetIsNullForSQL() & "(b.penalinterest,0) + " & cDataCommon.GetIsNullForSQL() & "(b.FLDSIQInterest,0) + " & cDataCommon.GetIsNullForSQL() & _
                   "(b.AgclgInterest,0) <> 0 "
 
@@ -299,7 +299,7 @@ ExitProc:
                    cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & " +  " & _
                    "a.IntGracePrd as EffDate "
 
-            strSelectQuery = strSelectQuery & "  from accoumtmaster a, accounts b where  a.acno = b.acno and " & _
+            strSelectQuery = strSelectQuery & "  from accountmaster a, accounts b where  a.acno = b.acno and " & _
                   "a.DrInterestApplDate >= '" & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' and (b.closingdate is null or b.closingdate >='" & _
                   cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' ) and " & _
                   "a.DrInterest <> 0 and a.InterestIndDr = 1 "
@@ -316,7 +316,7 @@ ExitProc:
                    cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & " + " & _
                    "a.IntGracePrd as EffDate "
 
-            strSelectQuery = strSelectQuery & "  from accoumtmaster a, accounts b where  a.acno = b.acno and " & _
+            strSelectQuery = strSelectQuery & "  from accountmaster a, accounts b where  a.acno = b.acno and " & _
                   "a.DrInterestApplDate >= '" & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' and (b.closingdate is null or b.closingdate >='" & _
                   cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' ) and " & _
                   "a.PenalInterest <> 0 " & _
@@ -358,7 +358,7 @@ ExitProc:
                     cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & " + " & _
                     "a.IntGracePrd as EffDate "
 
-            strSelectQuery = strSelectQuery & "  from accoumtmaster a, accounts b where  a.acno = b.acno and " & _
+            strSelectQuery = strSelectQuery & "  from accountmaster a, accounts b where  a.acno = b.acno and " & _
                    "a.DrInterestApplDate >= '" & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' and (b.closingdate is null or b.closingdate >='" & _
                    cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & "' ) and " & _
                    "a.DrInterest <> 0 and (a.InterestIndDr = 2  or a.NPA = 1) "
