@@ -1218,3 +1218,118 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (12, 3, 'OpeningBalance', 0, 'OpeningBalance', 'Balances', 1),
   (12, 4, 'ClosingBalance', 0, 'ClosingBalance', 'Balances', 1)
 GO
+
+-- Balance sheet layout (J04/J34): groups per balance sheet type (bBalanceSheetGroupMst numbers Code
+-- max + 1), their subgroups (Auto numbered by the server; GLPL.SubGroupAuto points at it), the
+-- schedule heads, subgroup entries and final groups of the published statements.
+IF OBJECT_ID('BalanceSheetGroupMst') IS NULL
+CREATE TABLE BalanceSheetGroupMst (
+  Code int NOT NULL,
+  Descr varchar(100),
+  BalanceSheetType int,
+  IndexID int,
+  PRIMARY KEY (Code)
+)
+GO
+IF OBJECT_ID('BalanceSheetSubGroupMst') IS NULL
+CREATE TABLE BalanceSheetSubGroupMst (
+  Auto int IDENTITY(1,1) NOT NULL,
+  GroupID int,
+  SubGroupCode int,
+  Descr varchar(100),
+  IndexID int,
+  Compressed smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('BalanceSheetHeadEntry') IS NULL
+CREATE TABLE BalanceSheetHeadEntry (
+  Code int NOT NULL,
+  Descr varchar(100),
+  BalanceSheetType int,
+  IndexID int,
+  PRIMARY KEY (Code)
+)
+GO
+IF OBJECT_ID('BalanceSheetSubGrpEntry') IS NULL
+CREATE TABLE BalanceSheetSubGrpEntry (
+  Auto int IDENTITY(1,1) NOT NULL,
+  GroupID int,
+  SubGroupCode int,
+  Descr varchar(100),
+  IndexID int,
+  ScheduleNo varchar(20),
+  CashFlow smallint,
+  NoteGroup smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Final groups; LiqCode/LiqDescr/RegDescr place a group in the liquidity and regulatory returns.
+IF OBJECT_ID('BalanceSheetFinalGroup') IS NULL
+CREATE TABLE BalanceSheetFinalGroup (
+  Auto int IDENTITY(1,1) NOT NULL,
+  GroupID int,
+  SubGroupCode int,
+  FinalGroupCode int,
+  Descr varchar(100),
+  IndexID int,
+  LiqCode int,
+  LiqDescr varchar(100),
+  RegDescr varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO
+-- GL heads grouped for the GL/PL reports by a group and subgroup name (dGLPL, dGLPLHeadMapping).
+IF OBJECT_ID('AccountGroupMapping') IS NULL
+CREATE TABLE AccountGroupMapping (
+  AcNo numeric(18,0) NOT NULL,
+  GroupName varchar(100) NOT NULL,
+  SubGroupName varchar(100) NOT NULL,
+  PRIMARY KEY (AcNo, GroupName, SubGroupName)
+)
+GO
+-- The constitutions an account type and currency is kept for (dAccountType replaces the rows; Auto
+-- numbered by the server).
+IF OBJECT_ID('AcTypeConstitutionMapping') IS NULL
+CREATE TABLE AcTypeConstitutionMapping (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcType smallint,
+  CurrencyCode varchar(10),
+  ConstitutionCode smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Loan account types mapped to a loan type header for the society returns (clsSociety).
+IF OBJECT_ID('AcTypeMap') IS NULL
+CREATE TABLE AcTypeMap (
+  Code smallint NOT NULL,
+  MapCode smallint,
+  PRIMARY KEY (Code)
+)
+GO
+-- Names of the activity, authority (reference) and account-closing-reason codes the account codes and
+-- reports show, one row per code and language.
+IF OBJECT_ID('ActivityCode') IS NULL
+CREATE TABLE ActivityCode (
+  Code int NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+IF OBJECT_ID('Authority') IS NULL
+CREATE TABLE Authority (
+  Code int NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+IF OBJECT_ID('AcCloseReason') IS NULL
+CREATE TABLE AcCloseReason (
+  Code int NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO

@@ -888,3 +888,136 @@ CREATE TABLE CustAdditionalInfo (
   TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
 )
 GO
+
+-- Aadhaar numbers mapped to accounts (dAadhaarNumberMapping): AutoNo numbered by the server; a
+-- change keeps the row it replaces in PrevAuto; Status 9 = unmapped; FileRefAuto = the mapper file.
+IF OBJECT_ID('AadhaarNumberMapping') IS NULL
+CREATE TABLE AadhaarNumberMapping (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  AadhaarNumber numeric(12,0),
+  AcNo numeric(18,0),
+  BranchCode int,
+  OprId int,
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryNode int,
+  Status smallint,
+  Authorised smallint,
+  SprId int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  PrevAuto int,
+  FileGenerated smallint,
+  FileRefAuto int,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Mapper (FileType 1) and return (2) files generated (dAadhaarNumberMapping numbers AutoNo max + 1).
+IF OBJECT_ID('AadhaarFileHistory') IS NULL
+CREATE TABLE AadhaarFileHistory (
+  AutoNo int NOT NULL,
+  FileName varchar(200),
+  GenOprId int,
+  GenDate datetime,
+  GenDateTime datetime,
+  BankAadharIIN numeric(18,0),
+  FileType smallint,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Inward Aadhaar-based credit files: a header per file and its lines (VoucherEntry = accounts found).
+IF OBJECT_ID('AadhaarInwardHeader') IS NULL
+CREATE TABLE AadhaarInwardHeader (
+  AutoNo int NOT NULL,
+  FileName varchar(200),
+  SettlementDate datetime,
+  BranchCode int,
+  DebitAcNo numeric(18,0),
+  OprId int,
+  Spr int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
+IF OBJECT_ID('AadhaarInwardDetails') IS NULL
+CREATE TABLE AadhaarInwardDetails (
+  HeaderAuto int,
+  AcNo numeric(18,0),
+  VoucherEntry smallint,
+  FileGenerated smallint,
+  FileRefAuto int
+)
+GO
+-- Black-listed persons by instructing authority (bBlackListedCustomers; dBlackListedCustomers numbers
+-- AutoId max + 1); Status 9 = unmarked.
+IF OBJECT_ID('BlackListedCustomers') IS NULL
+CREATE TABLE BlackListedCustomers (
+  AutoId int NOT NULL,
+  InstructingAuthority int,
+  CustomerNumber int,
+  CustomerType int,
+  Name varchar(200),
+  FirstName varchar(100),
+  MiddleName varchar(100),
+  LastName varchar(100),
+  Name4 varchar(100),
+  ResAddress1 varchar(100),
+  ResAddress2 varchar(100),
+  ResAddress3 varchar(100),
+  ResCity varchar(50),
+  LicenceNo varchar(50),
+  PassportNumber varchar(50),
+  PassportIssuePlace varchar(100),
+  PassportIssueDate datetime,
+  PAN varchar(20),
+  RegistrationNo varchar(50),
+  TazkiraNo varchar(50),
+  XMLDataId bigint,
+  Phone1 varchar(30),
+  Phone2 varchar(30),
+  Nationality varchar(100),
+  BirthDate datetime,
+  BirthPlace varchar(100),
+  Quality varchar(100),
+  Designation varchar(200),
+  Remarks varchar(2000),
+  IsBlackListed smallint,
+  BlackListedDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  EntryDate datetime,
+  UnMarkDate datetime,
+  UnMarkRemarks varchar(255),
+  UnMarkOpr int,
+  UnMarkSpr int,
+  UnMarkAuthoDate datetime,
+  PRIMARY KEY (AutoId)
+)
+GO
+-- Customers black-listed by name at a branch (dBlackListedCustomers inserts them).
+IF OBJECT_ID('BlackListByName') IS NULL
+CREATE TABLE BlackListByName (
+  CustNo int,
+  FirstName varchar(100),
+  MiddleName varchar(100),
+  LastName varchar(100),
+  TrnDate datetime,
+  BranchCode int,
+  Opr int,
+  EntryNode int,
+  EntryTime datetime,
+  BlackListedRemarks varchar(255)
+)
+GO
+-- Devices a daily agent may work from (dCustomer joins them to DailyAgent on AgentId).
+IF OBJECT_ID('AgentDeviceMapping') IS NULL
+CREATE TABLE AgentDeviceMapping (
+  AgentId int NOT NULL,
+  DeviceId varchar(100) NOT NULL,
+  Status smallint,
+  PRIMARY KEY (AgentId, DeviceId)
+)
+GO

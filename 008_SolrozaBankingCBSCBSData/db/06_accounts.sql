@@ -998,3 +998,142 @@ CREATE TABLE AccountStatus (
   PRIMARY KEY (Code, LangId)
 )
 GO
+
+-- An account's number in the books it was migrated from (OldAcno "TYPE-serial"), looked up by the
+-- reports, interest and deposit look-ups.
+IF OBJECT_ID('AccountMapping') IS NULL
+CREATE TABLE AccountMapping (
+  Acno numeric(18,0) NOT NULL,
+  OldAcno varchar(50),
+  PRIMARY KEY (Acno)
+)
+GO
+-- Accounts the statement runs leave out (dAccounts: "acno not in (select acno from accountstmtview)").
+IF OBJECT_ID('AccountStmtView') IS NULL
+CREATE TABLE AccountStmtView (
+  Acno numeric(18,0) NOT NULL,
+  PRIMARY KEY (Acno)
+)
+GO
+-- Accounts closed to all users but those listed for them (dAccounts.12 checks both; dUsers saves the
+-- allowed users).
+IF OBJECT_ID('AccountAccessNotAllowed') IS NULL
+CREATE TABLE AccountAccessNotAllowed (
+  AcNo numeric(18,0) NOT NULL,
+  PRIMARY KEY (AcNo)
+)
+GO
+IF OBJECT_ID('AccountAccessForUsers') IS NULL
+CREATE TABLE AccountAccessForUsers (
+  AcNo numeric(18,0) NOT NULL,
+  UserId int NOT NULL,
+  PRIMARY KEY (AcNo, UserId)
+)
+GO
+-- The account directory the look-ups list by account type.
+IF OBJECT_ID('AccountDirectory') IS NULL
+CREATE TABLE AccountDirectory (
+  Acno numeric(18,0) NOT NULL,
+  Name varchar(100),
+  AcType smallint,
+  Status smallint,
+  Balance money,
+  LinkAccount numeric(18,0),
+  PRIMARY KEY (Acno)
+)
+GO
+-- Accounts opened from the mobile channel (dAccounts inserts AcNo with Status 0).
+IF OBJECT_ID('AccountOpenFromMobile') IS NULL
+CREATE TABLE AccountOpenFromMobile (
+  AcNo numeric(18,0) NOT NULL,
+  Status smallint,
+  PRIMARY KEY (AcNo)
+)
+GO
+-- Why a new account was rejected (dAccounts; Auto numbered by the server).
+IF OBJECT_ID('AccountRejectReasons') IS NULL
+CREATE TABLE AccountRejectReasons (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  Reason varchar(255),
+  Opr int,
+  Spr int,
+  EntryTime datetime,
+  RejectDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Account cards printed (bAccountCardPrintDtl); CardStatus A/R/E = active, reprinted, expired.
+IF OBJECT_ID('AccountCardPrintDtl') IS NULL
+CREATE TABLE AccountCardPrintDtl (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  CustNo int,
+  PrintDateTime datetime,
+  Operator int,
+  CardStatus varchar(1),
+  IssueDate datetime,
+  ExpiryDate datetime,
+  CorrOpr int,
+  CorrTime datetime,
+  Remarks varchar(255),
+  NewAuto int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Signatories and documents of an account-opening application (bAccountOpeningSignatories,
+-- bAccountOpeningDocument: RefAuto = the application).
+IF OBJECT_ID('AccountOpeningSignatories') IS NULL
+CREATE TABLE AccountOpeningSignatories (
+  Auto int NOT NULL,
+  RefAuto int,
+  Title varchar(10),
+  FirstName varchar(100),
+  MiddleName varchar(100),
+  Surname varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  DateOfBirth datetime,
+  CountryCode int,
+  StateCode int,
+  CityCode int,
+  PinCode int,
+  EmailAddress varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AccountOpeningDocument') IS NULL
+CREATE TABLE AccountOpeningDocument (
+  Auto int NOT NULL,
+  RefAuto int,
+  FileName varchar(255),
+  Description varchar(255),
+  DocumentType varchar(50),
+  Document varbinary(max),
+  PRIMARY KEY (Auto)
+)
+GO
+-- The account type an application opens per base type and currency (dAccountOpening).
+IF OBJECT_ID('AccountOpeningMapping') IS NULL
+CREATE TABLE AccountOpeningMapping (
+  BaseType smallint NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  AcType smallint,
+  PRIMARY KEY (BaseType, CurrencyCode)
+)
+GO
+-- Accounts opened in bulk per batch (bAcOpenBulkDetails; dAcOpenBulkDetails numbers Auto).
+IF OBJECT_ID('AcOpenBulkDetails') IS NULL
+CREATE TABLE AcOpenBulkDetails (
+  Auto int NOT NULL,
+  BatchId int,
+  BranchCode int,
+  AcNo numeric(18,0),
+  CustomerNumber int,
+  CustomerName varchar(100),
+  OpeningDate datetime,
+  SaveStatus varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO
