@@ -545,3 +545,110 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Branch grades (bBranchGrade; GradeId numbered max + 1).
+IF OBJECT_ID('BranchGrade') IS NULL
+CREATE TABLE BranchGrade (
+  GradeId smallint NOT NULL,
+  GradeDesc varchar(100),
+  PRIMARY KEY (GradeId)
+)
+GO
+-- A branch's cash holding limits per currency (the cash position and day-end reports read them).
+IF OBJECT_ID('BranchCashLimit') IS NULL
+CREATE TABLE BranchCashLimit (
+  BranchCode int NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  MinCashLimit money,
+  MaxCashLimit money,
+  ReqCash money,
+  ReqBank money,
+  PRIMARY KEY (BranchCode, CurrencyCode)
+)
+GO
+-- A branch's transaction limits per currency, own and inter-branch, by cash, clearing and transfer
+-- (bBranchTrnLimit).
+IF OBJECT_ID('BranchTrnLimit') IS NULL
+CREATE TABLE BranchTrnLimit (
+  BranchCode int NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  CreditCash money,
+  CreditClearing money,
+  CreditTransfer money,
+  DebitCash money,
+  DebitClearing money,
+  DebitTransfer money,
+  IBCreditCash money,
+  IBCreditClearing money,
+  IBCreditTransfer money,
+  IBDebitCash money,
+  IBDebitClearing money,
+  IBDebitTransfer money,
+  PRIMARY KEY (BranchCode, CurrencyCode)
+)
+GO
+-- Reminders to users or branches (bBankReminders; dBankReminders numbers Auto, BatchId groups a
+-- message sent to many) and the bank's notices shown at login (BankInformations; Status 9 = removed).
+IF OBJECT_ID('BankReminders') IS NULL
+CREATE TABLE BankReminders (
+  Auto int NOT NULL,
+  BranchCode int,
+  UserID int,
+  ReminderType smallint,
+  Message varchar(500),
+  LevelID smallint,
+  RemindDate datetime,
+  RemindExpDate datetime,
+  EntryDate datetime,
+  EntryOpr varchar(20),
+  EntryNode int,
+  EntryIP varchar(50),
+  Status smallint,
+  BatchId int,
+  RemoveOpr int,
+  RemoveDateTime datetime,
+  RemoveNode int,
+  RemoveIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('BankInformations') IS NULL
+CREATE TABLE BankInformations (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  IsLatestUpdate smallint,
+  DisplayMessage varchar(1000),
+  StartDate datetime,
+  EndDate datetime,
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryOpr int,
+  EntryNode int,
+  EntryIP varchar(50),
+  Status smallint,
+  RemoveDate datetime,
+  RemoveTime datetime,
+  RemoveOpr int,
+  RemoveNode int,
+  RemoveIP varchar(50),
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Messages on a branch's bulletin board for a date (bBulletinBoard; Auto numbered per branch and date).
+IF OBJECT_ID('BulletinBoard') IS NULL
+CREATE TABLE BulletinBoard (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Particulars varchar(500),
+  NodeID int,
+  UserID int,
+  MessageID smallint,
+  LevelID smallint,
+  Counter smallint,
+  MaxCount smallint,
+  Expired smallint,
+  ExpiryDate datetime,
+  DailyAuto int,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

@@ -208,3 +208,46 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (1, 'EN-US', 'MASTERS', 'MST'),
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
+
+-- Accounts a user may post to on the credit or debit side (bAcAccessRights).
+IF OBJECT_ID('AcAccessRights') IS NULL
+CREATE TABLE AcAccessRights (
+  OperatorId int NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  CrDr smallint NOT NULL,
+  EntryOpr int,
+  EntryNode int,
+  EntryDate datetime,
+  PRIMARY KEY (OperatorId, AcNo, CrDr)
+)
+GO
+-- Functions that need a second user's authorisation (dAuthorizationMast; ReasonReq = a reason is asked).
+IF OBJECT_ID('AuthorisationMaster') IS NULL
+CREATE TABLE AuthorisationMaster (
+  ProgId int NOT NULL,
+  FunctionName varchar(100),
+  Category smallint,
+  ReasonReq smallint,
+  PRIMARY KEY (ProgId)
+)
+GO
+-- Who looked at an account's balance, photo or signature (dBankMaster logs each look; Auto numbered by
+-- the server).
+IF OBJECT_ID('BalancePhotoSignAccess') IS NULL
+CREATE TABLE BalancePhotoSignAccess (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  FunctionID int,
+  SubFunctionId int,
+  AccessDate datetime,
+  AccessTime datetime,
+  UserID int,
+  TerminalID int,
+  Status smallint,
+  ClientIP varchar(50),
+  MacAuto int,
+  AppServerName varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO

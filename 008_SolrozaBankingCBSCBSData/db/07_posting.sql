@@ -400,3 +400,28 @@ CREATE TABLE OffLineLimits (
   Authorised smallint
 )
 GO
+
+-- Back-dated transfers waiting for approval (dDailytransactions; AutoNo numbered by the server).
+IF OBJECT_ID('BackDatedTrans') IS NULL
+CREATE TABLE BackDatedTrans (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  DebitAcNo numeric(18,0),
+  CreditAcNo numeric(18,0),
+  Amount money,
+  DebitParti varchar(255),
+  CreditParti varchar(255),
+  ModuleType smallint,
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryOpr int,
+  EntryNode int,
+  Authorised smallint,
+  Status smallint,
+  IsApproved smallint,
+  ApprovedOpr int,
+  IsApprovedTime datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -121,3 +121,19 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (519, 6, 'EntryOpr', 0, 'EntryOpr', 'VaultMaster', 2),
   (519, 7, 'EntryNode', 0, 'EntryNode', 'VaultMaster', 2)
 GO
+
+-- Notes and coins held per currency and denomination (bBimbMaster; Auto numbered by the server; the
+-- currency chest adds or takes the chest's notes; Status 9 = removed).
+IF OBJECT_ID('BimbMaster') IS NULL
+CREATE TABLE BimbMaster (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Currency varchar(10),
+  Description varchar(100),
+  Denomination money,
+  NoOfNotes int,
+  Operator int,
+  EntryTime datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

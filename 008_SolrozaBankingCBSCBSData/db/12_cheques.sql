@@ -150,3 +150,18 @@ CREATE TABLE ProductIntegration (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Other banks and their branches (bBankMaster; Code given by the client).
+IF OBJECT_ID('BankMaster') IS NULL
+CREATE TABLE BankMaster (
+  Code int NOT NULL,
+  BankName varchar(100),
+  BranchName varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  City varchar(50),
+  Pin varchar(10),
+  PRIMARY KEY (Code)
+)
+GO

@@ -287,3 +287,49 @@ CREATE TABLE TrnClgDetails (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- Outward clearing cheques counted per branch (bBranchWiseCheques) and per drawee bank
+-- (bBankWiseCheques) for a clearing date and type; Auto numbered by the server.
+IF OBJECT_ID('BranchWiseCheques') IS NULL
+CREATE TABLE BranchWiseCheques (
+  Auto int IDENTITY(1,1) NOT NULL,
+  CityCode smallint,
+  BranchCode int,
+  ClgDate datetime,
+  ClgType smallint,
+  NoofCheques int,
+  Amount money,
+  EntryBranchCode int,
+  SendToBranch smallint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  SendOpr int,
+  RecdByBranch smallint,
+  GeneratedFileName varchar(255),
+  FileWithHdrFtr smallint,
+  FileWithFiller smallint,
+  ClgAuto int,
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('BankWiseCheques') IS NULL
+CREATE TABLE BankWiseCheques (
+  Auto int IDENTITY(1,1) NOT NULL,
+  CityCode smallint,
+  ClgDate datetime,
+  ClgType smallint,
+  BankCode int,
+  NoofCheques int,
+  Amount money,
+  EntryBranchCode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  Send smallint,
+  SendOpr int,
+  PRIMARY KEY (Auto)
+)
+GO

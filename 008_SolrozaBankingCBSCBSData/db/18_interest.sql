@@ -28,3 +28,32 @@ CREATE TABLE RateMaster (
   PRIMARY KEY (Acno, EffectiveDate)
 )
 GO
+
+-- The day's balance products and interest of the accounts whose type calculates daily products
+-- (dDayBegin inserts the columns in this order and works out rates and interest on them).
+IF OBJECT_ID('AccountDailyProduct') IS NULL
+CREATE TABLE AccountDailyProduct (
+  Acno numeric(18,0),
+  ProductDate datetime,
+  ClearBalance money,
+  PendingClg money,
+  DebitProduct money,
+  CreditProduct money,
+  AgClgProduct money,
+  PenalProduct money,
+  DrIntRate money,
+  CrIntRate money,
+  AgClgIntRate money,
+  PenalIntRate money,
+  DebitInterest money,
+  CreditInterest money,
+  AgClgInterest money,
+  PenalInterest money,
+  PenalOnPrn money,
+  PenalOnInt money,
+  InterestInd7 money,
+  PenalInterestInd7 money,
+  AccumulatedInt money,
+  PenalAccumulatedInt money
+)
+GO

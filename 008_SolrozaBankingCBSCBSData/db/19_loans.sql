@@ -270,3 +270,57 @@ CREATE TABLE LoanPreCloser (
   Status smallint
 )
 GO
+
+-- Loan recovery assigned to an employee (bAccountRecoveryAssign; Auto given by the client).
+IF OBJECT_ID('AccountRecoveryMst') IS NULL
+CREATE TABLE AccountRecoveryMst (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  EmployeeCode varchar(20),
+  EmployeeName varchar(100),
+  ClearingBalance money,
+  Remarks varchar(255),
+  AssignDate datetime,
+  Operator int,
+  EntryDateTime datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Overdue loans put on the day's lists for a caller, field officer or collector (AssignTo = the user)
+-- or for the first, second and third notice (dNewDate; Auto numbered by the server; Status 9 = done).
+IF OBJECT_ID('AssignmentListCaller') IS NULL
+CREATE TABLE AssignmentListCaller (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, AssignTo int, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AssignmentListFieldOfficer') IS NULL
+CREATE TABLE AssignmentListFieldOfficer (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, AssignTo int, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AssignmentListCollector') IS NULL
+CREATE TABLE AssignmentListCollector (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, AssignTo int, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AssignmentListNotice1') IS NULL
+CREATE TABLE AssignmentListNotice1 (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AssignmentListNotice2') IS NULL
+CREATE TABLE AssignmentListNotice2 (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('AssignmentListNotice3') IS NULL
+CREATE TABLE AssignmentListNotice3 (
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), TrnDate datetime, Balance money, OverdueAmt money,
+  DueDate datetime, DueInst int, AssignFor smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO

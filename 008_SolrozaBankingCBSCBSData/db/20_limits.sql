@@ -254,3 +254,180 @@ GO
 -- data whose code is a security nature).
 INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO
+
+-- Securities of agricultural and other advances, one row per security of a limit (Acno, LimitNumber),
+-- read by the society and security-register reports (clsSociety, clsVELTAZOReport, dDCBTdStatement).
+IF OBJECT_ID('AgrLiveStockSecurity') IS NULL
+CREATE TABLE AgrLiveStockSecurity (
+  Acno numeric(18,0),
+  LimitNumber int,
+  SecName smallint,
+  Name varchar(100),
+  Class varchar(50),
+  Breed varchar(50),
+  Qty int,
+  LiveStkValue money
+)
+GO
+IF OBJECT_ID('AgrLandSecurity') IS NULL
+CREATE TABLE AgrLandSecurity (
+  Acno numeric(18,0),
+  LimitNumber int,
+  LandClass smallint,
+  OwnerName varchar(100),
+  Address varchar(255),
+  RevNo varchar(50),
+  Area numeric(18,2),
+  LandValue money
+)
+GO
+IF OBJECT_ID('AgrCropSecurity') IS NULL
+CREATE TABLE AgrCropSecurity (
+  Acno numeric(18,0),
+  LimitNumber int,
+  Season varchar(50),
+  CropName varchar(100),
+  CultivatedArea numeric(18,2),
+  ProducedAcer numeric(18,2),
+  Unit varchar(20),
+  CropValue money
+)
+GO
+IF OBJECT_ID('AgrFarmMachSecurity') IS NULL
+CREATE TABLE AgrFarmMachSecurity (
+  Acno numeric(18,0),
+  LimitNumber int,
+  MachName varchar(100)
+)
+GO
+IF OBJECT_ID('AgrFisheriesSecurity') IS NULL
+CREATE TABLE AgrFisheriesSecurity (
+  Acno numeric(18,0),
+  LimitNumber int,
+  ItemName varchar(100)
+)
+GO
+-- Farm machinery and fisheries details of an account as the advance statement prints them.
+IF OBJECT_ID('AgrFarmMachSec') IS NULL
+CREATE TABLE AgrFarmMachSec (
+  Acno numeric(18,0),
+  MachName varchar(100),
+  Description varchar(255),
+  EsitCost money,
+  LandArea numeric(18,2),
+  AnnualUsage varchar(50),
+  MachValue money
+)
+GO
+IF OBJECT_ID('AgrFisheriesSec') IS NULL
+CREATE TABLE AgrFisheriesSec (
+  Acno numeric(18,0),
+  Item varchar(100),
+  Description varchar(255),
+  Area numeric(18,2),
+  Qty int,
+  ItemValue money
+)
+GO
+-- Bonds pledged against an advance (CompanyCode = ScriptMaster.Code).
+IF OBJECT_ID('BondSecurity') IS NULL
+CREATE TABLE BondSecurity (
+  Acno numeric(18,0),
+  CompanyCode int,
+  CertificateNo varchar(50),
+  NoOfBonds int,
+  BondDate datetime,
+  BondAmount money,
+  MaturityDate datetime,
+  MaturityAmount money
+)
+GO
+-- Property securities of an advance as the PRT and security reports read them.
+IF OBJECT_ID('AdvanceSecurity') IS NULL
+CREATE TABLE AdvanceSecurity (
+  SecurityId int NOT NULL,
+  Acno numeric(18,0),
+  LimitNumber int,
+  BranchCode int,
+  SecurityCode int,
+  SerialNumber int,
+  Name varchar(100),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  RevenueSurveyNo varchar(50),
+  CitySurveyNo varchar(50),
+  FinalPlotNo varchar(50),
+  SubPlotNo varchar(50),
+  BlockNo varchar(50),
+  WardNumber varchar(50),
+  TPSchemeNo varchar(50),
+  TitleRectNo varchar(50),
+  TitleDate datetime,
+  NorthBoundry varchar(100),
+  SouthBoundry varchar(100),
+  EastBoundry varchar(100),
+  WestBoundry varchar(100),
+  CarpetAres numeric(18,2),
+  AdvocateName varchar(100),
+  ValuerName varchar(100),
+  ValuationDate datetime,
+  ValuationAmount money,
+  InsurableAmount money,
+  SecurityValue money,
+  Status smallint,
+  PRIMARY KEY (SecurityId)
+)
+GO
+
+-- Auctions of a branch (bAuctionMst; AuctionNumber numbered max + 1) and the bidders licensed to take
+-- part (bBidderMst; Auto numbered max + 1); Status 9 = deleted.
+IF OBJECT_ID('AuctionMaster') IS NULL
+CREATE TABLE AuctionMaster (
+  AuctionNumber int NOT NULL,
+  BranchCode int NOT NULL,
+  AuctionDate datetime,
+  EntryDate datetime,
+  AuctionAmount money,
+  CurrencyFrom varchar(10),
+  CurrencyTo varchar(10),
+  AuctionType smallint,
+  SettlementDate datetime,
+  CutOffRate numeric(18,6),
+  Remarks varchar(255),
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  Status tinyint,
+  BidSelectionOpr int,
+  BidSelectionSpr int,
+  CorrDate datetime,
+  CorrOpr int,
+  CorrSpr int,
+  CorrNode int,
+  OldAuctionDate datetime,
+  OldAuctionAmount money,
+  OldCurrencyFrom varchar(10),
+  OldCurrencyTo varchar(10),
+  OldAuctionType smallint,
+  OldRemarks varchar(255),
+  PRIMARY KEY (AuctionNumber, BranchCode)
+)
+GO
+IF OBJECT_ID('BidderMaster') IS NULL
+CREATE TABLE BidderMaster (
+  Auto smallint NOT NULL,
+  BidderName varchar(100),
+  LicenseNumber varchar(50),
+  PlaceOfIssue varchar(100),
+  IsBlackListed smallint,
+  Remarks varchar(255),
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  Status tinyint,
+  Sign tinyint,
+  Photo tinyint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -634,3 +634,121 @@ CREATE TABLE TrnIncomeLekage (
   PRIMARY KEY (BranchCode, TrnDate, DailyAuto)
 )
 GO
+
+-- Bond control heads per currency (bBondControl; Code numbered by the server; Status 9 = deleted).
+IF OBJECT_ID('BondControl') IS NULL
+CREATE TABLE BondControl (
+  Code int IDENTITY(1,1) NOT NULL,
+  Description varchar(100),
+  Currency varchar(10),
+  RBIRecvGLAcNo numeric(18,0),
+  HoGLAcno numeric(18,0),
+  Status smallint,
+  Operator int,
+  EntryTime datetime,
+  EntryNode int,
+  BrokerComm money,
+  BrokerCommPLAcNo numeric(18,0),
+  Comm money,
+  CommPLAcNo numeric(18,0),
+  LastCommApplDate datetime,
+  PRIMARY KEY (Code)
+)
+GO
+-- A borrower's particulars kept beside the customer (bBorrowerMaster, one row per customer).
+IF OBJECT_ID('BorrowerMaster') IS NULL
+CREATE TABLE BorrowerMaster (
+  CustomerCode int NOT NULL,
+  GroupCode int,
+  FileNo varchar(50),
+  FileLocation varchar(100),
+  Class varchar(50),
+  ProvidentFundNo int,
+  RelativeProvidentFundNo int,
+  DesignationNumber int,
+  CompanyName varchar(100),
+  Salary money,
+  ITOaNo varchar(50),
+  SSINumber varchar(50),
+  SSIDate datetime,
+  CSTNumber varchar(50),
+  CSTDate datetime,
+  ExciseNumber varchar(50),
+  Exporter varchar(50),
+  CompanyRegistrationNumber varchar(50),
+  AuthorisedCapital int,
+  PaidUpCapital int,
+  SebiNumber varchar(50),
+  SebiDate datetime,
+  BrokerNumber varchar(50),
+  DrivinglicenceNumber varchar(50),
+  Car1 varchar(50),
+  Car2 varchar(50),
+  ReferenceDirect varchar(100),
+  PropertyNumber varchar(50),
+  Property varchar(255),
+  Sanction varchar(100),
+  OtherAsset varchar(255),
+  Remark varchar(255),
+  PRIMARY KEY (CustomerCode)
+)
+GO
+-- Buyers of a branch's bills and their bankers (bBuyerMaster; Code numbered by the server).
+IF OBJECT_ID('BuyerMaster') IS NULL
+CREATE TABLE BuyerMaster (
+  Code int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  BuyerName varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  City varchar(50),
+  PinCode int,
+  BankName varchar(100),
+  BankAddress1 varchar(100),
+  BankAddress2 varchar(100),
+  BankAddress3 varchar(100),
+  BankCity varchar(50),
+  BankPinCode int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Bank guarantees received from other banks for an account (bBGReceive; Auto given by the client).
+IF OBJECT_ID('BGReceive') IS NULL
+CREATE TABLE BGReceive (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  RefNo varchar(50),
+  IssueBank varchar(100),
+  IssueBranch varchar(100),
+  Amount money,
+  CurrencyCode varchar(10),
+  IssueDate datetime,
+  ExpiryDate datetime,
+  PeriodMOnth int,
+  PeriodDays int,
+  Charges money,
+  Detail varchar(255),
+  Reason varchar(255),
+  Remark varchar(255),
+  SwiftCode varchar(20),
+  Operator int,
+  EntryNode int,
+  Supervisor int,
+  AuthoNode int,
+  Authorised int,
+  Status int,
+  EntryDate datetime,
+  AuthorisedDate datetime,
+  Dispatch int,
+  DispatchDate datetime,
+  CancelDate datetime,
+  ReceiveDate datetime,
+  ReceiveAmount money,
+  ReceiveOperator int,
+  ReceiveAuthorised int,
+  ReceiveSupervisor int,
+  PRIMARY KEY (Auto)
+)
+GO

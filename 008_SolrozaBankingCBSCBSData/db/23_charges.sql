@@ -219,3 +219,58 @@ CREATE TABLE STaxApplyLog (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+
+-- Action codes of direct charges (bActioncode) and their sub-codes (bActionSubcode, numbered max + 1
+-- within an action code).
+IF OBJECT_ID('ActionCode') IS NULL
+CREATE TABLE ActionCode (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  ShortDescr varchar(20),
+  PRIMARY KEY (Code)
+)
+GO
+IF OBJECT_ID('ActionSubcode') IS NULL
+CREATE TABLE ActionSubcode (
+  ActionCode smallint NOT NULL,
+  SubCode smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (ActionCode, SubCode)
+)
+GO
+-- Banking cash transaction tax: the rates per branch, account type and customer base type
+-- (bBCTTParameters; Auto numbered by the server) and the tax taken on each cash withdrawal
+-- (bBCTTTransactions, one row per branch, date and Auto).
+IF OBJECT_ID('BCTTParameters') IS NULL
+CREATE TABLE BCTTParameters (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AccountType smallint,
+  CustomerBaseType smallint,
+  Limit money,
+  Tax money,
+  PayableAcno numeric(18,0),
+  MinTaxAmt money,
+  MaxTaxAmt money,
+  GLAcno numeric(18,0),
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('BCTTTransactions') IS NULL
+CREATE TABLE BCTTTransactions (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Amount money,
+  TaxPercent real,
+  TaxAmount money,
+  Particulars varchar(255),
+  Status smallint,
+  GLAcno numeric(18,0),
+  VoucherGen smallint,
+  VoucherGenForNodal smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

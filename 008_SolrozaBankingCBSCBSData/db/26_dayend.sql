@@ -339,3 +339,59 @@ CREATE TABLE YearEndDates (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- The day-end balance check: per account and deposit the opening balance, the day's credits and debits,
+-- the balance they make and the master's balance, where they differ (dBalCheck inserts the columns in
+-- this order; the twelfth is the difference).
+IF OBJECT_ID('BalCheck') IS NULL
+CREATE TABLE BalCheck (
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  DepositNumber smallint,
+  Status smallint,
+  Particulars varchar(100),
+  BranchCode int,
+  OpeningBalance money,
+  TotalCredit money,
+  TotalDebit money,
+  CalculateBalance money,
+  ClosingBalance money,
+  Difference money
+)
+GO
+-- Database backups taken (bBackUpDetails; Auto numbered by the server) and the backup settings
+-- (bBackupParameters, one row).
+IF OBJECT_ID('BackUpDetails') IS NULL
+CREATE TABLE BackUpDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BackupDate datetime,
+  BackupType smallint,
+  BackupLabel varchar(100),
+  FullPath varchar(255),
+  BackupTakenBy int,
+  EnterBy int,
+  EntryNode int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+IF OBJECT_ID('BackupParameters') IS NULL
+CREATE TABLE BackupParameters (
+  AutoBackUp smallint,
+  PasswordReq smallint,
+  BackupPath varchar(255),
+  RestorePath varchar(255),
+  EntryOpr int,
+  CorrOpr int,
+  CompressBackup smallint,
+  DailySShotAtDE smallint,
+  SSPath varchar(255),
+  SSDBName varchar(100),
+  ReportingFromSS smallint,
+  IBDiffReq smallint,
+  DEBackUpFreq smallint,
+  BackUpDay smallint,
+  FullBackupDone smallint,
+  AddVoucherPrintLog smallint
+)
+GO

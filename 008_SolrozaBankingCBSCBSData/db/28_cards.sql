@@ -464,3 +464,41 @@ CREATE TABLE IBTrnLmtMaster (
   PRIMARY KEY (UserId, AcNo)
 )
 GO
+
+-- ATMs: their addresses (dATMMaster) and their cash GL head per currency and SMS settings (bATMDetails).
+IF OBJECT_ID('ATMMaster') IS NULL
+CREATE TABLE ATMMaster (
+  ATMId varchar(20) NOT NULL,
+  Name varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  City varchar(50),
+  State varchar(50),
+  Pin varchar(10),
+  CityCode int,
+  PRIMARY KEY (ATMId)
+)
+GO
+IF OBJECT_ID('ATMDetails') IS NULL
+CREATE TABLE ATMDetails (
+  ATMID varchar(20) NOT NULL,
+  CurrencyType varchar(10) NOT NULL,
+  BranchCode int,
+  UserID int,
+  GLACNO numeric(18,0),
+  SMSReqCodeList varchar(255),
+  SMSRespAddress varchar(255),
+  PRIMARY KEY (ATMID, CurrencyType)
+)
+GO
+-- Fields of the switch message of an ATM transaction (clsReport4 joins TrnAudit on Auto).
+IF OBJECT_ID('ATMSwitchMsgDetails') IS NULL
+CREATE TABLE ATMSwitchMsgDetails (
+  Auto int NOT NULL,
+  Field15 varchar(50),
+  Field32 varchar(50),
+  Field49 varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO

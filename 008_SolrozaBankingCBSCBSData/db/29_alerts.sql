@@ -83,3 +83,23 @@ CREATE TABLE SuspiciousCustomer (
   PRIMARY KEY (autoid)
 )
 GO
+
+-- Alert types and their message texts per language (LangCode 0 = the default text).
+IF OBJECT_ID('AlertParametersNew') IS NULL
+CREATE TABLE AlertParametersNew (
+  AlertType int NOT NULL,
+  LangCode int NOT NULL,
+  Descr varchar(100),
+  AlertDescr varchar(500),
+  MsgType smallint,
+  PRIMARY KEY (AlertType, LangCode)
+)
+GO
+-- Alert languages (bAlertParameterLang; Code numbered max + 1).
+IF OBJECT_ID('AlertParameterLang') IS NULL
+CREATE TABLE AlertParameterLang (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

@@ -199,3 +199,30 @@ GO
 -- Service types have no screen of their own in the library: the one the utility job pays.
 INSERT INTO UtilServiceType (Code, Descr, LangId) VALUES (1, 'ELECTRICITY', 'en-US')
 GO
+
+-- Utility bills loaded from a biller's file for collection (bBillCollection; Auto numbered by the server).
+IF OBJECT_ID('BillCollection') IS NULL
+CREATE TABLE BillCollection (
+  Auto int IDENTITY(1,1) NOT NULL,
+  FileName varchar(255),
+  BatchID int,
+  BillRefNo varchar(50),
+  CustNo int,
+  CustName varchar(100),
+  UtilityCode smallint,
+  EntryDate datetime,
+  PeriodFrom datetime,
+  PeriodTo datetime,
+  Amount money,
+  PaymentDueDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthoriseTime datetime,
+  PaymentOpr int,
+  PaymentDate datetime,
+  DailyTrnAuto int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

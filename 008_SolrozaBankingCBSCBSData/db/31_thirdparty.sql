@@ -138,3 +138,56 @@ CREATE TABLE CommemoRativeMst (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Brokers and their commission accounts (bBrokerMaster).
+IF OBJECT_ID('BrokerMaster') IS NULL
+CREATE TABLE BrokerMaster (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  BrokerType smallint,
+  BrokerAcno numeric(18,0),
+  LastCommApplDate datetime,
+  CommApplied money,
+  PRIMARY KEY (Code)
+)
+GO
+-- Bullion types per language (BullionType = the metal), a type's stock and rate-difference heads per
+-- branch (bBullionParameters) and the day's purchase and current values of the stock (bBullionStocks).
+IF OBJECT_ID('BullionTypeMst') IS NULL
+CREATE TABLE BullionTypeMst (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  BullionType smallint,
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+IF OBJECT_ID('BullionParameters') IS NULL
+CREATE TABLE BullionParameters (
+  BullionType smallint NOT NULL,
+  BranchCode int NOT NULL,
+  Descr varchar(100),
+  StockGLAcNo numeric(18,0),
+  BuRateDiffPLAcNo numeric(18,0),
+  CuRateDiffPLAcNo numeric(18,0),
+  EntryTime datetime,
+  Opr int,
+  Node int,
+  PRIMARY KEY (BullionType, BranchCode)
+)
+GO
+IF OBJECT_ID('BullionStocks') IS NULL
+CREATE TABLE BullionStocks (
+  BullionType smallint NOT NULL,
+  ValueDate datetime NOT NULL,
+  PWeight numeric(18,3),
+  PRate money,
+  PCuRate money,
+  PAmount money,
+  CWeight numeric(18,3),
+  CRate money,
+  CCuRate money,
+  CAmount money,
+  PRIMARY KEY (BullionType, ValueDate)
+)
+GO

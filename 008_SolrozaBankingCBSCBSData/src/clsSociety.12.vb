@@ -546,10 +546,8 @@ Partial Public Class clsSociety
             End If
 
             If mSecurityReport = 10 Then 'Agr.-Fisheries Security Register
-                ' This is the same query shape again, reading AgrFishriesSecurity under that table
-                ' name.
                 strSql = "select a.Alphacode,b.acno as AccountNo,b.Name, l.Amount as limit,l.SanctionDate as limitdate,c.*,a.accountname " & _
-                  "  from AgrFishriesSecurity c,Accounts b,AccountType a,LimitAccount l Where (c.acno = b.acno And b.actype = a.code " & _
+                  "  from AgrFisheriesSecurity c,Accounts b,AccountType a,LimitAccount l Where (c.acno = b.acno And b.actype = a.code " & _
                            "And c.acno = l.acno And c.limitnumber = l.limitnumber " & _
                            "And " & GetIsNullForSQL() & "(b.status,0) <> 9) and b.authorised=0 and " & _
                            "" & GetIsNullForSQL() & "(l.status,0)<>9 and c.acno between " & mFromNo & " and " & mToNo & "" & _
