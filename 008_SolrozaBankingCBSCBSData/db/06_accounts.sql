@@ -1238,3 +1238,7 @@ CREATE TABLE AccountOpening (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Credits waiting for authorisation on an account, added to its funds with ShadowDr taken off (DTalDd).
+ALTER TABLE AccountMaster ADD ShadowCr money
+GO

@@ -351,3 +351,6 @@ CREATE TABLE BudgetYearWise (
   PRIMARY KEY (BranchCode, FinancialYear, AcNo)
 )
 GO
+-- The actual expense of a budget detail that dBudgetAccounts adds up from its heads' debits.
+ALTER TABLE BudgetDetails ADD CurrYrActualExpense money
+GO
