@@ -549,7 +549,7 @@ GO
 -- Branch grades (bBranchGrade; GradeId numbered max + 1).
 IF OBJECT_ID('BranchGrade') IS NULL
 CREATE TABLE BranchGrade (
-  GradeId smallint NOT NULL,
+  GradeId int NOT NULL,
   GradeDesc varchar(100),
   PRIMARY KEY (GradeId)
 )
