@@ -120,13 +120,14 @@ Partial Public Class dDailytransactions
     End Function
 
     ''' <summary>
-    ''' Saves the rows of a table read by GetRecord. A new row without an Auto number takes the
-    ''' next one from GetNextAutoNo, so the caller can read it back from the row after the save.
+    ''' Saves the rows of a table read by GetRecord. A new row without an Auto number takes the next
+    ''' one of its branch and day from GetNextDailyAuto (as the posting procedure numbers them), so
+    ''' the caller can read it back from the row after the save.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             For Each row As DataRow In dt.Rows
-                If row.RowState = DataRowState.Added AndAlso IsDBNull(row("Auto")) Then row("Auto") = GetNextAutoNo(TableName)
+                If row.RowState = DataRowState.Added AndAlso IsDBNull(row("Auto")) Then row("Auto") = GetNextDailyAuto(CInt(row("BranchCode")), CDate(row("TrnDate")))
             Next
             Return UpdateDataTable(dt, True)
         Catch ex As Exception

@@ -114,6 +114,10 @@ Public Class InterBranchJobTests
         Assert.Equal(1S, done.Authorised)
         Assert.Equal(1S, done.RAuthorised)
         Assert.True(done.OScrollID > 0 AndAlso done.RScrollID > 0)
+        ' Each branch numbers its own vouchers of the day from BranchCode * 100000 + 1.
+        For Each leg As DataRow In Rows("select auto, branchcode from dailytransactions where trndate = '2026-12-14' and branchcode in (" & BrA & "," & BrB & ")").Rows
+            Assert.Equal(CInt(leg("branchcode")), CInt(leg("auto")) \ 100000)
+        Next
     End Sub
 
     ' A GL head of the branch, operated by it.
