@@ -7,7 +7,8 @@ Imports Solroza.Banking.CBS.Enums
 ' vault type and vault for branch 1, passed by a second user (not by their maker), opening balances
 ' with notes, 20000 moved from the storage vault to the main vault and 5000 paid from the main vault
 ' to cashier 1, with the bank's teller GL entries on: each leg writes a voucher on its vault's GL head,
-' authorised as it is entered (bank nature 25). Vault balances and the voucher read back.
+' authorised as it is entered (bank nature 25) and moving the head. Vault balances, heads and the voucher
+' read back.
 Public Class VaultJobTests
 
     Private Const MainHead As Double = 9999001000901
@@ -55,6 +56,7 @@ Public Class VaultJobTests
                 codes.Add(vault.Code)
             Next
 
+            Dim main0 As Decimal = Balance(MainHead, True), store0 As Decimal = Balance(StoreHead, True)
             Dim move As bVaultTransactions = Transfer(codes(1), StoreHead, 20000D, 20)
             move.ToVaultCode = codes(0)
             Assert.True(move.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -71,6 +73,10 @@ Public Class VaultJobTests
             Assert.Equal(5000D, voucher.Amount)
             Assert.Equal(MainHead, voucher.AcNo)
             Assert.Equal(CShort(EnumClass.TransactionNatureEnum.Credit), CShort(voucher.CrDr))
+            ' The vouchers, authorised as they are entered, move the heads: the strong room's head is
+            ' credited 20000, the main vault's debited 20000 (received) and credited 5000 (paid out).
+            Assert.Equal(store0 + 20000D, Balance(StoreHead, True))
+            Assert.Equal(main0 - 15000D, Balance(MainHead, True))
 
             Dim main As New bVaultBalances, store As New bVaultBalances
             Assert.True(main.GetRecord(codes(0)))
