@@ -96,8 +96,13 @@ Public Class InterBranchJobTests
         Assert.True(o.IsValid(1), o.ErrorStr)
         Assert.True(o.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim ibit As Integer = o.AutoID
+        Dim glA0 As Decimal = Balance(GlA, True), ibitA0 As Decimal = Balance(IbitA, True)
+        Dim glB0 As Decimal = Balance(GlB, True), ibitB0 As Decimal = Balance(IbitB, True)
         Dim pass As New bIBITTransactions
         Assert.True(pass.PassReject(EnumClass.TransactionPassRejectEnum.Pass, 1, BrA, WorkingDate, ibit, 3, 2), pass.ErrorStr)
+        ' The pass posts A's two legs authorised: its head credited, its IBIT account debited.
+        Assert.Equal(glA0 + 500D, Balance(GlA, True))
+        Assert.Equal(ibitA0 - 500D, Balance(IbitA, True))
         ' The day end marks it; B then finds it among the entries to answer.
         Assert.True(New dIBITTransactions().UpdateDayEndIndicator(ibit, WorkingDate, BrA))
         Dim resp As DataTable = New bIBITTransactions().GetListForResp(3, itemCode, BrA, WorkingDate, WorkingDate, BrB)
@@ -114,6 +119,11 @@ Public Class InterBranchJobTests
         Assert.Equal(1S, done.Authorised)
         Assert.Equal(1S, done.RAuthorised)
         Assert.True(done.OScrollID > 0 AndAlso done.RScrollID > 0)
+        ' B's answering legs are written unpassed (GenerateVoucher sets no Authorised on that side):
+        ' they wait for their pass and move nothing yet.
+        Assert.Equal(2, Rows("select auto from dailytransactions where authorised = 0 and branchcode = " & BrB & " and scrollid = " & done.RScrollID).Rows.Count)
+        Assert.Equal(glB0, Balance(GlB, True))
+        Assert.Equal(ibitB0, Balance(IbitB, True))
         ' Each branch numbers its own vouchers of the day from BranchCode * 100000 + 1.
         For Each leg As DataRow In Rows("select auto, branchcode from dailytransactions where trndate = '2026-12-14' and branchcode in (" & BrA & "," & BrB & ")").Rows
             Assert.Equal(CInt(leg("branchcode")), CInt(leg("auto")) \ 100000)
