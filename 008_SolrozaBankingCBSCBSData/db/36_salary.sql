@@ -11,3 +11,16 @@ CREATE TABLE StaffSalary (
 GO
 IF OBJECT_ID('AccCheck') IS NULL CREATE TABLE AccCheck (OriginalAccNo varchar(30) NOT NULL PRIMARY KEY, NewAccNo varchar(30))
 GO
+-- The entries of a CMS daily collection batch (J36: bCMSCollectionTrans / dCMSCollectionTrans), one per
+-- cash, clearing, transfer or OCC voucher of the batch (TrnType 1, 2, 3, 9); dCMSCollectionTrans numbers
+-- Auto. Authorised 1 once the batch is passed (Status 9 rejected); DailyAuto is the posted voucher.
+CREATE TABLE CMSCollectionTrans (
+  Auto int NOT NULL PRIMARY KEY,
+  TrnDate datetime, BranchCode int, BatchId int, CollAgentCode int, TrnType smallint, CrDR smallint,
+  AcNo numeric(18,0), Amount money, ChequeNo int, ChequeDate datetime, ClgType smallint, BankCode smallint,
+  ClgBranch int, Particulars varchar(200), DrawerName varchar(100), RefNo int, DealerNo int,
+  ReceiptPrint smallint, SMSAlert smallint, EMail smallint, TrfAcNo numeric(18,0), Opr int, Spr int,
+  Authorised smallint, EntryTime datetime, EntryNode smallint, Status smallint, AuthoNode int,
+  AuthoTime datetime, DailyAuto int
+)
+GO
