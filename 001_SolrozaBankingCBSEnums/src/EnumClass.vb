@@ -1261,10 +1261,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum BookingTrnTypeEnum
-        Cash
-        TransactionByTransfer
-        OCC
-        Clearing
+        Cash = 1
+        TransactionByTransfer = 3
+        OCC = 9
+        Clearing = 2
     End Enum
 
     Public Enum BooleanDataEnum
@@ -1346,10 +1346,10 @@ Public Class EnumClass
     End Enum
 
     Public Enum CollTrnType
-        Cash
-        Clearing
-        Transfer
-        OCC
+        Cash = 1
+        Clearing = 2
+        Transfer = 3
+        OCC = 9
     End Enum
 
     Public Enum CustomerCategory

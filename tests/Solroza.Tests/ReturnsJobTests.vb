@@ -137,6 +137,26 @@ Public Class ReturnsJobTests
         Assert.Equal("INR", back.CurrencyCode)
         Assert.Equal(7500D, back.ClgAmount)
         Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1).Select("CollAgent = " & agentNo).Length)
+
+        ' The first day's cash, four vouchers of 2500 for the corporate account, entered, saved against
+        ' the batch (counts and total agree) and passed: each entry is posted and linked to its voucher.
+        Dim corporate As Double = OpenAccountAt(1, "SWIFT COURIERS CMS", otherBranch:=True)
+        For i As Integer = 1 To 4
+            Dim e As New bCMSCollectionTrans With {.TrnDate = #12/14/2026#, .BranchCode = 1, .BatchId = batches(0), .CollAgentCode = agentNo,
+                .TrnType = EnumClass.BookingTrnTypeEnum.Cash, .CrDR = EnumClass.TransactionNatureEnum.Credit, .AcNo = CLng(corporate),
+                .Amount = 2500D, .Particulars = "CMS CASH " & i, .OPR = 1, .EntryNode = 3, .EntryTime = Now}
+            Assert.True(e.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim cms As New bCMSCollectionTrans
+        Assert.True(cms.SaveBatch(batches(0), EnumClass.BookingTrnTypeEnum.Cash), cms.ErrorStr)
+        Assert.True(cms.PassRejectBatch(1, batches(0), EnumClass.BookingTrnTypeEnum.Cash, 2, 4, Now), cms.ErrorStr)
+        Dim posted As New bCMSDailyCollection
+        Assert.True(posted.GetRecord(batches(0)))
+        Assert.Equal(2S, posted.CashStatus)
+        Dim vouchers As DataTable = Rows("select d.amount, d.type from cmscollectiontrans c, dailytransactions d where c.batchid = " & batches(0) &
+            " and c.authorised = 1 and d.auto = c.dailyauto and d.branchcode = 1 and d.trndate = c.trndate and d.acno = " & corporate)
+        Assert.Equal(4, vouchers.Rows.Count)
+        Assert.Equal(10000D, vouchers.Rows.Cast(Of DataRow).Sum(Function(r) CDec(r("amount"))))
     End Sub
 
     <Fact>
