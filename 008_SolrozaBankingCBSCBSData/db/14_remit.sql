@@ -126,6 +126,7 @@ GO
 
 -- Electronic payments (J14): the RTGS/NEFT parameters (one active row, Status 0; a save marks the old one 9),
 -- the bank/IFSC master and the message log, as bRTGSParameter, bRTGSBankMaster and bRTGSNEFTMsgLog name them.
+-- RTGSTime/NEFTTime hold one 'start-end' window per weekday, Sunday first, joined by ^ (bRTGSOutTransactions.IsValid).
 CREATE TABLE RTGSParameter (
   Auto int IDENTITY(1,1) PRIMARY KEY,
   RTGSMinLimit float,
@@ -139,8 +140,8 @@ CREATE TABLE RTGSParameter (
   EntryDate datetime,
   EntryNode int,
   Status int,
-  RTGSTime varchar(10),
-  NEFTTime varchar(10),
+  RTGSTime varchar(100),
+  NEFTTime varchar(100),
   ParentBankAcNo numeric(18,0),
   AllowRTGSOnHoliday smallint,
   AllowRTGSOverTimeLimit smallint,

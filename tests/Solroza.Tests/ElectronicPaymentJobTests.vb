@@ -59,7 +59,8 @@ Public Class ElectronicPaymentJobTests
         p.GetRecord()
         p.RTGSMinLimit = 200000 : p.OtherCustGLAcNo = CLng(OtherBankHead) : p.AllowRTGS = True : p.AllowNEFT = True
         p.UpperTimeLimit = 30 : p.ClassIIIExpRemDays = 7 : p.Entry_Operator = "1" : p.EntryNode = 3
-        p.EntryDate = WorkingDate : p.RTGSTime = "16:30" : p.NEFTTime = "18:00"
+        ' One window a weekday, Sunday first (the whole day, so the run passes at any hour).
+        p.EntryDate = WorkingDate : p.RTGSTime = String.Join("^", Enumerable.Repeat("0.00-23.59", 7)) : p.NEFTTime = p.RTGSTime
         Assert.True(p.InsertUpdateRecord())
     End Sub
 
@@ -132,7 +133,8 @@ Public Class ElectronicPaymentJobTests
         Client.Run(AddressOf NeftScenario)
     End Sub
 
-    ' Two outward NEFT transfers from an SB account of a four-digit branch (the branch with its BIC code and Class III certificate, the RTGS out head in the currency), entered by the
+    ' Two outward NEFT transfers from an SB account of a four-digit branch (the branch with its BIC code and a Class III certificate
+    ' valid for a year, so the day's NEFT window is checked; the RTGS out head in the currency), entered by the
     ' admin and authorised by the checker, which posts Dr SB / Cr RTGS out head as passed legs; the admin can't authorise
     ' his own entry; the message of the first is logged.
     Private Shared Sub NeftScenario()
@@ -142,7 +144,7 @@ Public Class ElectronicPaymentJobTests
         Dim sb As Double = FundedSb()
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(Br))
-        branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddDays(1)
+        branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddYears(1)
         Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim checker As Integer = ClientSetup.Checker()
         SetPassingLimit(1, 100000D, Br)
