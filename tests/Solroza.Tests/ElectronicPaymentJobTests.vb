@@ -184,10 +184,11 @@ Public Class ElectronicPaymentJobTests
         Assert.Equal(CByte(1), done.Authorised)
         Assert.True(done.DailyScrollID > 0)
         ' Its two legs, passed, in the scroll the transfer keeps: Dr the SB account, Cr the RTGS out head.
-        Dim legs As DataTable = New Db().Table("SELECT AcNo, Amount, Authorised FROM DailyTransactions WHERE BranchCode = " & Br & " AND ScrollID = " & done.DailyScrollID & " AND VoucherTakenFrom = " & CInt(EnumClass.ModuleTypesEnum.RTGSOut_42) & " AND AcNo IN (" & sb & ", " & OutHead & ") ORDER BY AcNo")
+        Dim legs As DataTable = New Db().Table("SELECT AcNo, Amount, Authorised, CrDr FROM DailyTransactions WHERE BranchCode = " & Br & " AND ScrollID = " & done.DailyScrollID & " AND VoucherTakenFrom = " & CInt(EnumClass.ModuleTypesEnum.RTGSOut_42) & " AND AcNo IN (" & sb & ", " & OutHead & ") ORDER BY AcNo")
         Assert.Equal({sb, OutHead}, legs.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
         Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(3000D, CDec(r("Amount"))))
         Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("Authorised"))))
+        Assert.Equal({4, 3}, legs.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("CrDr"))).ToArray())
         Dim log As New bRTGSNEFTMsgLog With {.TrnDate = WorkingDate, .Type = 2, .sourceType = 1, .Message = done.UTRNO}
         Assert.True(log.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bRTGSNEFTMsgLog().GetRecord(log.Auto))
