@@ -5105,8 +5105,8 @@ Public Class EnumClass
         NPAProvision
         enuNpaCalculation
         Cash_DR_Payment_1
-        Transfer_Dr_5
-        PassingOrRejecting
+        Transfer_Dr_5 = 5
+        PassingOrRejecting = 139
         internalTransfer
         tpfForRepayment
         SI

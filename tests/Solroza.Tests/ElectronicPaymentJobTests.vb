@@ -156,6 +156,7 @@ Public Class ElectronicPaymentJobTests
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
 
+        Dim sb0 As Decimal = Balance(sb), out0 As Decimal = Balance(OutHead, True)
         Dim refs As New List(Of Long)
         For Each t In {Tuple.Create("J14B0000001", 3000D), Tuple.Create("J14B0000002", 2000D)}
             Dim neft As New bRTGSOutTransactions With {.Type = 1, .BranchCode = Br, .TrnDate = WorkingDate, .DrAcno = sb, .TransAmount = t.Item2,
@@ -179,6 +180,9 @@ Public Class ElectronicPaymentJobTests
             Assert.True(autho.PassReturnReject(EnumClass.TransactionPassRejectEnum.Pass, Br, ref, 3, checker), autho.ErrorStr)
         Next
 
+        ' The passed legs move the balances: the SB account debited 5000, the RTGS out head credited 5000.
+        Assert.Equal(sb0 - 5000D, Balance(sb))
+        Assert.Equal(out0 + 5000D, Balance(OutHead, True))
         Dim done As New bRTGSOutTransactions
         Assert.True(done.GetRecord(Br, refs(0)))
         Assert.Equal(CByte(1), done.Authorised)
