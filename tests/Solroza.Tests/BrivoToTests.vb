@@ -67,6 +67,7 @@ Public Class BrivoToTests
     ' Kept in the client's application domain between its two scenarios.
     Private Shared sUtr As String
     Private Shared dblSb, dblLoan As Double
+    Private Shared decIn0, decPool0 As Decimal
 
     <Fact>
     Public Sub AnInwardFileIsPostedThroughTheHostOnce()
@@ -123,6 +124,7 @@ Public Class BrivoToTests
             inr.RTGSInAcNo = CLng(InHead)
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
+        decIn0 = Balance(InHead, True) : decPool0 = Balance(PoolHead, True)
         dblSb = OpenAccountAt(Br, "NEHA JOSHI", 10, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
         dblLoan = OpenAccountAt(Br, "NEHA JOSHI", 50, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
         ' The loan's details, from which the posting splits its repayment (FillLoanInfo).
@@ -142,11 +144,15 @@ Public Class BrivoToTests
         db.Save(dt)
     End Sub
 
-    ' The file's pair in the batch the call gave; each row flagged with its batch, and its two legs: Dr the
+    ' The file's pair in the batch the call gave, its heads moved; each row flagged with its batch, and its two legs: Dr the
     ' account, Cr the pool head.
     Private Shared Sub PostedScenario()
         Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo")
         Assert.Equal({InHead, PoolHead}, pair.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
+        ' The pair goes in passed and moves its heads: the inward head credited, the pool debited with the file's 3000
+        ' (the rows' legs wait for their pass).
+        Assert.Equal(decIn0 + 3000D, Balance(InHead, True))
+        Assert.Equal(decPool0 - 3000D, Balance(PoolHead, True))
         Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'")
         Assert.Equal(2, rows.Rows.Count)
         For Each r As DataRow In rows.Rows
