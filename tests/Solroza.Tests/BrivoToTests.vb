@@ -67,7 +67,7 @@ Public Class BrivoToTests
     ' Kept in the client's application domain between its two scenarios.
     Private Shared sUtr As String
     Private Shared dblSb, dblLoan As Double
-    Private Shared decIn0, decPool0 As Decimal
+    Private Shared decIn0, decPool0, decFile As Decimal
 
     <Fact>
     Public Sub AnInwardFileIsPostedThroughTheHostOnce()
@@ -142,6 +142,8 @@ Public Class BrivoToTests
             dt.Rows.Add(r)
         Next
         db.Save(dt)
+        ' The call posts every row of the file not yet posted (a run whose host never answered leaves its rows).
+        decFile = CDec(db.Table("SELECT SUM(Amount) AS Amount FROM RTGSNEFTInTrn WHERE VoucherPosted = 0 AND FileID = " & FileID).Rows(0)("Amount"))
     End Sub
 
     ' The file's pair in the batch the call gave, its heads moved; each row flagged with its batch, and its two legs: Dr the
@@ -149,10 +151,11 @@ Public Class BrivoToTests
     Private Shared Sub PostedScenario()
         Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo")
         Assert.Equal({InHead, PoolHead}, pair.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
-        ' The pair goes in passed and moves its heads: the inward head credited, the pool debited with the file's 3000
-        ' (the rows' legs wait for their pass).
-        Assert.Equal(decIn0 + 3000D, Balance(InHead, True))
-        Assert.Equal(decPool0 - 3000D, Balance(PoolHead, True))
+        ' The pair goes in passed and moves its heads: the inward head credited, the pool debited with the file's total
+        ' (3000 for this run's rows; the rows' legs wait for their pass).
+        Assert.True(decFile >= 3000D)
+        Assert.Equal(decIn0 + decFile, Balance(InHead, True))
+        Assert.Equal(decPool0 - decFile, Balance(PoolHead, True))
         Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'")
         Assert.Equal(2, rows.Rows.Count)
         For Each r As DataRow In rows.Rows
