@@ -67,6 +67,7 @@ Public Class BrivoToTests
     ' Kept in the client's application domain between its two scenarios.
     Private Shared sUtr As String
     Private Shared dblSb, dblLoan As Double
+    Private Shared decIn0, decPool0, decFile As Decimal
 
     <Fact>
     Public Sub AnInwardFileIsPostedThroughTheHostOnce()
@@ -123,6 +124,7 @@ Public Class BrivoToTests
             inr.RTGSInAcNo = CLng(InHead)
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
+        decIn0 = Balance(InHead, True) : decPool0 = Balance(PoolHead, True)
         dblSb = OpenAccountAt(Br, "NEHA JOSHI", 10, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
         dblLoan = OpenAccountAt(Br, "NEHA JOSHI", 50, NewCustomer(Br, "NEHA JOSHI", "MS"), 0)
         ' The loan's details, from which the posting splits its repayment (FillLoanInfo).
@@ -140,13 +142,20 @@ Public Class BrivoToTests
             dt.Rows.Add(r)
         Next
         db.Save(dt)
+        ' The call posts every row of the file not yet posted (a run whose host never answered leaves its rows).
+        decFile = CDec(db.Table("SELECT SUM(Amount) AS Amount FROM RTGSNEFTInTrn WHERE VoucherPosted = 0 AND FileID = " & FileID).Rows(0)("Amount"))
     End Sub
 
-    ' The file's pair in the batch the call gave; each row flagged with its batch, and its two legs: Dr the
+    ' The file's pair in the batch the call gave, its heads moved; each row flagged with its batch, and its two legs: Dr the
     ' account, Cr the pool head.
     Private Shared Sub PostedScenario()
         Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo")
         Assert.Equal({InHead, PoolHead}, pair.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
+        ' The pair goes in passed and moves its heads: the inward head credited, the pool debited with the file's total
+        ' (3000 for this run's rows; the rows' legs wait for their pass).
+        Assert.True(decFile >= 3000D)
+        Assert.Equal(decIn0 + decFile, Balance(InHead, True))
+        Assert.Equal(decPool0 - decFile, Balance(PoolHead, True))
         Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'")
         Assert.Equal(2, rows.Rows.Count)
         For Each r As DataRow In rows.Rows

@@ -59,7 +59,8 @@ Public Class ElectronicPaymentJobTests
         p.GetRecord()
         p.RTGSMinLimit = 200000 : p.OtherCustGLAcNo = CLng(OtherBankHead) : p.AllowRTGS = True : p.AllowNEFT = True
         p.UpperTimeLimit = 30 : p.ClassIIIExpRemDays = 7 : p.Entry_Operator = "1" : p.EntryNode = 3
-        p.EntryDate = WorkingDate : p.RTGSTime = "16:30" : p.NEFTTime = "18:00"
+        ' One window a weekday, Sunday first (the whole day, so the run passes at any hour).
+        p.EntryDate = WorkingDate : p.RTGSTime = String.Join("^", Enumerable.Repeat("0.00-23.59", 7)) : p.NEFTTime = p.RTGSTime
         Assert.True(p.InsertUpdateRecord())
     End Sub
 
@@ -132,7 +133,8 @@ Public Class ElectronicPaymentJobTests
         Client.Run(AddressOf NeftScenario)
     End Sub
 
-    ' Two outward NEFT transfers from an SB account of a four-digit branch (the branch with its BIC code and Class III certificate, the RTGS out head in the currency), entered by the
+    ' Two outward NEFT transfers from an SB account of a four-digit branch (the branch with its BIC code and a Class III certificate
+    ' valid for a year, so the day's NEFT window is checked; the RTGS out head in the currency), entered by the
     ' admin and authorised by the checker, which posts Dr SB / Cr RTGS out head as passed legs; the admin can't authorise
     ' his own entry; the message of the first is logged.
     Private Shared Sub NeftScenario()
@@ -142,7 +144,7 @@ Public Class ElectronicPaymentJobTests
         Dim sb As Double = FundedSb()
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(Br))
-        branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddDays(1)
+        branch.BICCode = "J14B0001014" : branch.RTGSType = 3 : branch.ClassIIIExpDate = WorkingDate.AddYears(1)
         Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim checker As Integer = ClientSetup.Checker()
         SetPassingLimit(1, 100000D, Br)
@@ -154,6 +156,7 @@ Public Class ElectronicPaymentJobTests
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
 
+        Dim sb0 As Decimal = Balance(sb), out0 As Decimal = Balance(OutHead, True)
         Dim refs As New List(Of Long)
         For Each t In {Tuple.Create("J14B0000001", 3000D), Tuple.Create("J14B0000002", 2000D)}
             Dim neft As New bRTGSOutTransactions With {.Type = 1, .BranchCode = Br, .TrnDate = WorkingDate, .DrAcno = sb, .TransAmount = t.Item2,
@@ -177,15 +180,19 @@ Public Class ElectronicPaymentJobTests
             Assert.True(autho.PassReturnReject(EnumClass.TransactionPassRejectEnum.Pass, Br, ref, 3, checker), autho.ErrorStr)
         Next
 
+        ' The passed legs move the balances: the SB account debited 5000, the RTGS out head credited 5000.
+        Assert.Equal(sb0 - 5000D, Balance(sb))
+        Assert.Equal(out0 + 5000D, Balance(OutHead, True))
         Dim done As New bRTGSOutTransactions
         Assert.True(done.GetRecord(Br, refs(0)))
         Assert.Equal(CByte(1), done.Authorised)
         Assert.True(done.DailyScrollID > 0)
         ' Its two legs, passed, in the scroll the transfer keeps: Dr the SB account, Cr the RTGS out head.
-        Dim legs As DataTable = New Db().Table("SELECT AcNo, Amount, Authorised FROM DailyTransactions WHERE BranchCode = " & Br & " AND ScrollID = " & done.DailyScrollID & " AND VoucherTakenFrom = " & CInt(EnumClass.ModuleTypesEnum.RTGSOut_42) & " AND AcNo IN (" & sb & ", " & OutHead & ") ORDER BY AcNo")
+        Dim legs As DataTable = New Db().Table("SELECT AcNo, Amount, Authorised, CrDr FROM DailyTransactions WHERE BranchCode = " & Br & " AND ScrollID = " & done.DailyScrollID & " AND VoucherTakenFrom = " & CInt(EnumClass.ModuleTypesEnum.RTGSOut_42) & " AND AcNo IN (" & sb & ", " & OutHead & ") ORDER BY AcNo")
         Assert.Equal({sb, OutHead}, legs.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
         Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(3000D, CDec(r("Amount"))))
         Assert.All(legs.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("Authorised"))))
+        Assert.Equal({4, 3}, legs.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("CrDr"))).ToArray())
         Dim log As New bRTGSNEFTMsgLog With {.TrnDate = WorkingDate, .Type = 2, .sourceType = 1, .Message = done.UTRNO}
         Assert.True(log.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bRTGSNEFTMsgLog().GetRecord(log.Auto))
