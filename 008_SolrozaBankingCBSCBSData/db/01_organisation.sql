@@ -545,3 +545,47 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Countries per language (customer, CIBIL and report joins on Code and LangId).
+CREATE TABLE Country (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), ShortCode varchar(10), PRIMARY KEY (Code, LangId)
+)
+GO
+-- Controlling branches of each branch and their accounts (dControllingBranchMaster).
+CREATE TABLE ControllingBranchMaster (
+  Srno int NOT NULL, BranchCode int, BranchName varchar(100), Acno numeric(18,0), IsAcAvailable int,
+  ControllingBranchCode int, Status smallint, Opr smallint, EntryNode int, ControllingGroup smallint, PRIMARY KEY (Srno)
+)
+GO
+-- Departments of an organisation (dDepartmentMaster).
+CREATE TABLE DepartmentMaster (
+  Code int NOT NULL, Descr varchar(100), OrgCode int, Status smallint, PRIMARY KEY (Code)
+)
+GO
+-- External locations (bExternalLocation).
+CREATE TABLE ExternalLocation (
+  AlphaCode varchar(20) NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (AlphaCode, LangId)
+)
+GO
+-- Districts per language (cities refer to them by RefDistCode).
+CREATE TABLE District (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- Errors the program logs (basGen).
+CREATE TABLE ErrorLog (
+  EntryDate datetime, Errortype smallint, BranchCode int, ClassName varchar(100), FunctionName varchar(100),
+  ErrDesc varchar(100), ClientIP varchar(50), UserCode int, AlphaCode varchar(20), EntryTime datetime
+)
+GO
+-- GL accounts counted for CRR (dAccounts).
+CREATE TABLE CRRAcno (
+  Acno numeric(18,0)
+)
+GO
+-- Teller limits of a branch per currency (dCurrWiseBranchDtl).
+CREATE TABLE CurrWiseBranchDtl (
+  BranchCode int NOT NULL, CurrencyCode varchar(10) NOT NULL, MinTellerLimit money, MaxTellerLimit money,
+  ReceivedGLACNO numeric(18,0), PRIMARY KEY (BranchCode, CurrencyCode)
+)
+GO

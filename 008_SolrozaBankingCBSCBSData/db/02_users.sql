@@ -208,3 +208,10 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (1, 'EN-US', 'MASTERS', 'MST'),
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
+
+-- The menu of the DC channel (dDC_menulist_net).
+CREATE TABLE DC_menulist_net (
+  Code int NOT NULL, ParentCode int, UserRights varchar(50), MenuLevel smallint, IsTitle smallint,
+  MenuLink varchar(255), MenuMsg varchar(255), FunctionName varchar(100), Progid int, PRIMARY KEY (Code)
+)
+GO

@@ -888,3 +888,163 @@ CREATE TABLE CustAdditionalInfo (
   TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
 )
 GO
+
+-- Documents a customer or security may be asked for (bDocumentMaster).
+CREATE TABLE DocumentMaster (
+  Auto int NOT NULL, Description varchar(100), Date1 datetime, Date2 datetime, Number1 varchar(50),
+  Number2 varchar(50), Quantity1 int, Quantity2 int, UnitofMeasure1 varchar(50), UnitofMeasure2 varchar(50),
+  Amount1 money, Amount2 money, Operator int, Supervisor int, Authorised smallint, Status smallint,
+  CustBankDocument smallint, PRIMARY KEY (Auto)
+)
+GO
+-- The documents each security nature needs (bDocumentMasterMapping).
+CREATE TABLE DocumentMasterMapping (
+  Auto int NOT NULL, SecurityNature smallint, Document1Id int, Document2Id int, Document3Id int, Document4Id int,
+  Document5Id int, Document6Id int, Document7Id int, Document8Id int, Document9Id int, Document10Id int,
+  Document11Id int, Document12Id int, Document13Id int, Document14Id int, Document15Id int, Document16Id int,
+  Document17Id int, Document18Id int, Document19Id int, Document20Id int, Operator int, Supervisor int,
+  Authorised smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Customer constitutions per language (customer and report joins).
+CREATE TABLE Constitution (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- Customer groups and their group limit (bCustomerGroupMaster).
+CREATE TABLE CustomerGroupMaster (
+  Code int NOT NULL, Description varchar(100), EmailID varchar(100), GroupLimit money, NotRate decimal(15,6), PRIMARY KEY (Code)
+)
+GO
+-- Customer categories per language (customer and report joins).
+CREATE TABLE Category (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- Customer classifications per language (customer and report joins).
+CREATE TABLE Classification (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- A customer's spouse and family (dCustomerSpoues).
+CREATE TABLE CustomerSpouse (
+  CustNo int NOT NULL, SpouseCode smallint NOT NULL, SpouseName varchar(100), CustId int, BranchCode int,
+  Relation smallint, DateOfBirth datetime, Occupation smallint, Operator int, Supervisor int, Authorised smallint,
+  Status smallint, PRIMARY KEY (CustNo, SpouseCode)
+)
+GO
+-- A customer's authorised signatories (dCustSignatories).
+CREATE TABLE CustSignatories (
+  Auto int NOT NULL, BranchCode int, CustNo int, DepositNumber smallint, Name varchar(100), Designation varchar(50),
+  Limit money, EffectiveDate datetime, ExpiryDate datetime, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- A customer's death marked and the authority to operate (bCustomerDeathHistory).
+CREATE TABLE CustomerDeathHistory (
+  Auto int NOT NULL, BranchCode int, CustNo int, DeathDate datetime, IntimationDate datetime, EntryDate datetime,
+  EntryOpr int, EntryAuthorisedDate datetime, EntrySpr int, EntryAuthorised smallint, EntryStatus smallint,
+  AuthorityEntryDate datetime, Remarks varchar(255), AuthorityEntryOpr int, AuthorityEntryAuthDate datetime,
+  AuthorityEntrySpr int, AuthorityEntryAuthorised smallint, AuthorityEntryStatus smallint, MarkInd smallint,
+  UserDeptWiseAutho smallint, Authorised smallint, Death smallint, AuthorityToOperate smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- A customer's nominees (dCustomerNominee).
+CREATE TABLE CustomerNominee (
+  Auto int NOT NULL, CustNo int, BranchCode int, Name varchar(100), Relation varchar(100), BirthDate datetime,
+  RelationCode smallint, Percentage money, Status smallint, NomineeCustNo int, PRIMARY KEY (Auto)
+)
+GO
+-- Credit bureau gap data for an account (bCIBILGapDataEntry).
+CREATE TABLE CIBILGapDataEntry (
+  AutoNo int NOT NULL, BranchCode int, CustId int, Acno numeric(18,0), PurposeOfFinancing smallint,
+  ContractNegativeStatus smallint, BirthSurname varchar(100), FateStatus smallint, BusinessName varchar(100),
+  MonthlyExpense money, IndividualNegativeStatus smallint, NewTazkiraNumber int, PassportIssuerCountry int,
+  ForeignUniqueId int, LabourCard varchar(50), IndividualResPostalCode int, TradeName varchar(100),
+  LegalForm smallint, BusinessStatus smallint, NoOfEmployees smallint, CompanyAddressPostalCode int,
+  AdditionalInformation varchar(50), Status smallint, Authorised smallint, OperatorId int, SupervisorId int,
+  EntryDate datetime, AuthorisedDate datetime, PRIMARY KEY (AutoNo)
+)
+GO
+-- Directors related to a customer (dCustDirRelation).
+CREATE TABLE CustDirRelation (
+  Auto int NOT NULL, BranchCode int, CustNo int, Acno numeric(18,0), DirCode smallint, RelCode smallint,
+  MapDate datetime, Opr smallint, EntryNode int, Status smallint, DelOpr smallint, DelNode int, DelDate datetime, PRIMARY KEY (Auto)
+)
+GO
+-- Customer numbers merged into another (dCustomer).
+CREATE TABLE CustNoChangeHistory (
+  CustNo int, AcNoList varchar(50), CorrDate datetime, MappedCustNo int, CorrTime datetime, Opr smallint,
+  Node smallint, Auto int
+)
+GO
+-- Customer freezes and their release (dCustomerFreez).
+CREATE TABLE CustomerFreez (
+  Auto int NOT NULL, CustNo int, WorkingDate datetime, Reason varchar(100), IsFreez smallint, Operator int,
+  EntryNode int, EntryTime datetime, Status smallint, Authorised smallint, Supervisor int, AuthoNode int,
+  AuthoriseTime datetime, FreezType smallint, PRIMARY KEY (Auto)
+)
+GO
+-- A customer marked insolvent (bCustInsolventHistory).
+CREATE TABLE CustomerInsolventHistory (
+  Auto int NOT NULL, BranchCode int, CustNo int, InsolventDate datetime, InsolventRemarks varchar(100),
+  EntryDate datetime, EntryAuthorisedDate datetime, EntryOpr int, EntryAuthorised smallint, EntryStatus smallint,
+  EntrySpr int, AuthorityEntryDate datetime, AuthorityEntryAuthoDate datetime, AuthorityRemarks varchar(100),
+  AuthorityOpr int, AuthorityEntryAutho smallint, AuthorityEntryStatus smallint, AuthoritySpr int, MarkInd smallint,
+  UserDeptWiseAutho smallint, Authorised smallint, InSolvent smallint, AuthorityToOperate smallint, PRIMARY KEY (Auto)
+)
+GO
+-- The KYC fields a customer base type must have (dCustomerDefaultPara).
+CREATE TABLE CustomerKYCPara (
+  TableCode smallint, FieldCode smallint, FieldDescr varchar(100), Mandatary int, CustBaseType smallint
+)
+GO
+-- Employees retired (dCustomer).
+CREATE TABLE EmployeeRetireHistory (
+  RetireReason varchar(500), CustNo int, EmpID varchar(50), WorkingDate datetime, Node smallint, Opr smallint
+)
+GO
+-- Remarks on a customer (dCustomerRemarks).
+CREATE TABLE CustomerRemarks (
+  Auto int NOT NULL, BranchCode int, CustNo int, RemType smallint, Remarks varchar(255), Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- A customer's accounts at other banks (dCustOtherBankDetails).
+CREATE TABLE CustOtherBankDetails (
+  CustNo int NOT NULL, Srno int NOT NULL, AcName varchar(100), AcType smallint, BankName varchar(100),
+  BankAddress varchar(100), Status smallint, AcNumber varchar(30), PRIMARY KEY (CustNo, Srno)
+)
+GO
+-- Customers waiting (dCustomerFreez).
+CREATE TABLE customerwaiting (
+  CustomerNumber int, Code int, LoanNo int, OpenDate datetime, Name varchar(100), Address1 varchar(100),
+  Address2 varchar(100), Address3 varchar(100), City varchar(50), PinCode int, Phone varchar(20), Email varchar(100)
+)
+GO
+-- Customers marked operative or inoperative (dCustOperativeMarking).
+CREATE TABLE CustOperativeMarking (
+  Auto int NOT NULL, CustNo int, OperativeDate datetime, Operator int, EntryTime datetime, EntryNode int,
+  Authorised smallint, Supervisor int, AuthorisedTime datetime, AuthoNode int, Status smallint, Remarks varchar(255),
+  UserDeptWiseAutho smallint, IsInoperative smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Directors (dCustDirRelation).
+CREATE TABLE DirectorMaster (
+  Code int NOT NULL, Name varchar(100), PRIMARY KEY (Code)
+)
+GO
+-- Document types.
+CREATE TABLE DocumentTypeMaster (
+  Code int NOT NULL, Descr varchar(100), PRIMARY KEY (Code)
+)
+GO
+-- Employers of customers.
+CREATE TABLE EmployerMaster (
+  Code int NOT NULL, EmployerName varchar(100), EmployerAdd2 varchar(60), EmployerAdd3 varchar(60),
+  EmployerCity varchar(50), EmployerAdd1 varchar(60), EmployerPincode int, PRIMARY KEY (Code)
+)
+GO
+-- Castes (customer and report joins).
+CREATE TABLE Caste (
+  Code int NOT NULL, CDescr varchar(100), ReligionCode int, PRIMARY KEY (Code)
+)
+GO

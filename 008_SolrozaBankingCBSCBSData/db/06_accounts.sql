@@ -987,3 +987,10 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (3, 139, 'LogNumber', 0, 'LogNumber', 'AccountMaster', 1),
   (3, 140, 'ApplicationNumber', 0, 'ApplicationNumber', 'AccountMaster', 1)
 GO
+
+-- Charges applied on accounts with a zero balance (dChgAppAcWithZeroBal).
+CREATE TABLE CHGAPPACWITHZEROBAL (
+  Auto int NOT NULL, Acno numeric(18,0), ChargesAmount money, ChargesNo smallint, ChargesPattern int,
+  ChargesApplyDate datetime, Opr smallint, EntryNode int, EntryDate datetime, PRIMARY KEY (Auto)
+)
+GO

@@ -400,3 +400,24 @@ CREATE TABLE OffLineLimits (
   Authorised smallint
 )
 GO
+
+-- Borrowings (CFA) drawn and repaid, with their vouchers (bCFATransactions).
+CREATE TABLE CFATransactions (
+  TrnAuto int NOT NULL, TrnDate datetime, BranchCode int, Acno numeric(18,0), BorrowerAcNo numeric(18,0),
+  RBIAcNo numeric(18,0), CurrentAcNo numeric(18,0), TrnAmount money, CrDr smallint, Particulars varchar(200),
+  ChqNo int, ChqDate datetime, DrawalNo int, DemandNoteNo int, isborrowingTrn smallint, Status smallint,
+  Authorised smallint, EntryNode smallint, Opr smallint, Spr smallint, AuthoNode smallint, DailyAuto int,
+  TDBatchNumber int, RePayGenerete smallint, BalanceInstAmt money, TrnType smallint, Letterno int,
+  LetterDate datetime, OldAcno numeric(18,0), PRIMARY KEY (TrnAuto)
+)
+GO
+-- CFA repayments received (dLoanRepaymentsSchedule).
+CREATE TABLE CFArepaytrn (
+  Acno numeric(18,0), SerialNo int, Amount money, ReceiveDate datetime, TrnAuto varchar(50), Status smallint
+)
+GO
+-- Log of DABACS transfers (dDailytransactions).
+CREATE TABLE dabacsslog (
+  Status smallint, TrnDate datetime, drauto int, BranchCode int, BatchId int, crauto int
+)
+GO

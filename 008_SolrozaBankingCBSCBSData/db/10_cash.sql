@@ -121,3 +121,24 @@ CREATE TABLE TrnCurrencyConversion (
   PRIMARY KEY (Auto, BranchCode)
 )
 GO
+
+-- Cash deposit scrolls (dCashDepoScrollMst).
+CREATE TABLE CashDepoScrollMst (
+  Auto int NOT NULL, ScrollNo int, BranchCode int, TrnDate datetime, DailyAuto int, CashierAuto int,
+  Acno numeric(18,0), CurrencyCode varchar(10), Amount money, EntryOpr int, EntryNode int, EntryTime datetime,
+  Status smallint, Indicator smallint, Commission money, Exchange money, Particulars varchar(200),
+  statementrequest smallint, ATMCardRequest smallint, GeneralEnquriyMessage varchar(200), PRIMARY KEY (Auto)
+)
+GO
+-- Cash withdrawal requests (DCashWithdrawalRequest).
+CREATE TABLE CashWithdrawalRequest (
+  Auto int NOT NULL, BranchCode int, TrnDate datetime, Acno numeric(18,0), CustNo int, Amount money,
+  ForDate datetime, Status smallint, SRMSRefNo int, Opr smallint, DailyAuto int, TDBatchNumber int, EntryNode int,
+  Dailytrndate datetime, PRIMARY KEY (Auto)
+)
+GO
+-- Denominations of a currency (dDenoParameters).
+CREATE TABLE DenoParameters (
+  Auto smallint NOT NULL, CurrencyCode varchar(10), Srno int, Denomination int, Status smallint, IsCoin smallint, PRIMARY KEY (Auto)
+)
+GO

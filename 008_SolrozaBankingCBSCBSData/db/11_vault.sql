@@ -121,3 +121,31 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (519, 6, 'EntryOpr', 0, 'EntryOpr', 'VaultMaster', 2),
   (519, 7, 'EntryNode', 0, 'EntryNode', 'VaultMaster', 2)
 GO
+
+-- Currency chest entries: one row per chest voucher (bCurrencyChest).
+CREATE TABLE CurrencyChestMast (
+  ChestAuto int NOT NULL, TrnDate datetime, BranchCode int, Acno numeric(18,0), TrnAmount money, Opr smallint,
+  Spr smallint, Authorised smallint, AuthoNode smallint, Status smallint, Indicator smallint, c1 int, c2 int, C5 int,
+  C10 int, cOther int, cotherAmt money, OwnOthr smallint, Particulars varchar(200), PRIMARY KEY (ChestAuto)
+)
+GO
+-- The notes of a currency chest entry by denomination (dCurrencyChest).
+CREATE TABLE CurrencyChestTrans (
+  Auto int NOT NULL, ChestAuto int, BimbNo int, Denomination varchar(50), Notes money, Amount money, PRIMARY KEY (Auto)
+)
+GO
+-- Coins of a currency chest entry (dCurrencyChest).
+CREATE TABLE Coinmaster (
+  c1 int, c2 int, C5 int, C10 int, cOther int, cothAmt money
+)
+GO
+-- Cash-in-transit alerts (dTrnCashIntransit).
+CREATE TABLE CashInTransitAlert (
+  BranchCode int, Opr smallint
+)
+GO
+-- Cash-in-transit limits per currency (bCashInTransitParameter).
+CREATE TABLE CashInTransitParameter (
+  Auto int NOT NULL, TransactionLimit money, InsuranceLimit money, CurrencyCode varchar(10), PRIMARY KEY (Auto)
+)
+GO

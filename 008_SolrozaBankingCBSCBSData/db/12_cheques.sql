@@ -150,3 +150,77 @@ CREATE TABLE ProductIntegration (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Cheque books a branch sends back to head office (dChqBookTrfToHO).
+CREATE TABLE ChqBookTrfToHO (
+  Auto int NOT NULL, BatchId int, Pages smallint, Series varchar(6), StartPageNo int, BranchCode int,
+  TrfDate datetime, Opr smallint, EntryNode int, Spr smallint, AuthoNode int, Authorised smallint, Status smallint,
+  RecBy int, RecAuthorised smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Accounts barred from cheque books (dChequeBookNotAllowAcMst).
+CREATE TABLE ChequeBookNotAllowAcMst (
+  Auto int NOT NULL, Acno numeric(18,0), BranchCode int, Opr smallint, Spr smallint, EntryDate datetime,
+  EntryNode int, AuthoDate datetime, AuthoNode int, Status smallint, Authorised smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Cheque book requests (dChequeBookRequest).
+CREATE TABLE ChequeBookRequest (
+  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), Pages smallint, NoofBooks smallint,
+  Particulars varchar(200), Opr smallint, Spr smallint, Status smallint, Authorised smallint, EntryDate datetime,
+  AsciiGenerated smallint, AsciiGeneratedDate datetime, AsciiGeneratedOpr smallint, BearerOrder smallint,
+  StartingChqNumber int, EndingChqNumber int, PatternNo varchar(20), SubPatternNo varchar(20), Charges money, PRIMARY KEY (Auto)
+)
+GO
+-- Cheques marked unpaid (dChequeBook).
+CREATE TABLE ChequeUnPaidMarking (
+  Authorised smallint, Spr smallint, AuthorisedNode int, Acno numeric(18,0), ChequeAlpha varchar(10),
+  ChequeNumber int, Opr smallint, EntryTime datetime, NodeID int
+)
+GO
+-- Cheque book indent levels per branch grade (dChequeBookIndentPara).
+CREATE TABLE ChequeBookIndentPara (
+  BranchGrade smallint NOT NULL, Pages smallint NOT NULL, ChequeType smallint NOT NULL,
+  StationaryType smallint NOT NULL, SchemeAlpha varchar(10) NOT NULL, Series varchar(6) NOT NULL, MinStock int,
+  IndentSize int, PRIMARY KEY (BranchGrade, Pages, ChequeType, StationaryType, SchemeAlpha, Series)
+)
+GO
+-- Cheque book indents (dChequeBookIndentTrn).
+CREATE TABLE ChequeBookIndentTrn (
+  Auto int NOT NULL, BranchCode int, Pages smallint, ChequeType smallint, MinStock int, ExistingStock int,
+  IndentedStock int, IndentDate datetime, EntryTime datetime, FlagReceived smallint, ReceiveDate datetime,
+  ReceiveTime datetime, StationaryType smallint, SchemeAlpha varchar(10), Series varchar(6), IsManualEntry smallint,
+  EntryOpr int, EntryReason varchar(100), IsLive smallint, Available int, IndentSize int, PRIMARY KEY (Auto)
+)
+GO
+-- Cheque book stock per branch and size (dChequeBookStockTrnHO).
+CREATE TABLE chequebookStockMaster (
+  BranchCode int, Pages smallint, OpeningBalance money, Received smallint, Issued smallint
+)
+GO
+-- Cheque books withdrawn (dChequeBook).
+CREATE TABLE ChequebookWithdrawLog (
+  Acno numeric(18,0), DeletedDescr varchar(100), Opr smallint, EntryTime datetime, EntryNode int, Auto int
+)
+GO
+-- Cheque books reprinted (dChequeBook).
+CREATE TABLE ChequeBookRePrint (
+  RePrintDateTime datetime, RePrintNode int, BranchCode int, Acno numeric(18,0), ChequeAlpha varchar(10),
+  ChequeNumber int, RePrintOpr int
+)
+GO
+-- Cheques captured for CTS/TBA (dChqDetails).
+CREATE TABLE ChqDetails (
+  Auto int NOT NULL, TrnDate datetime, BranchCode int, LocalOutstation smallint, OwnOther smallint,
+  Acno numeric(18,0), AcNoAlpha varchar(50), Name varchar(100), ChqNo int, ChqDate datetime, Amount money,
+  BCBCode int, BankCode smallint, CityCode smallint, BrCode smallint, DrawerName varchar(100),
+  Particulars varchar(200), ClearingType smallint, ChargesPattern smallint, Charges money, FrontScanOver smallint,
+  FrontImgSize int, FrontImgDate datetime, BackScanOver smallint, BackImgSize int, BackImgDate datetime,
+  UniqueNo int, Authorised smallint, Opr smallint, Spr smallint, Status smallint, Exported smallint,
+  ExportMedia smallint, ExportDate datetime, ExportBy varchar(50), BookedInTBA smallint, BookingDate datetime,
+  BookingVchrNo int, PostedInTBA smallint, PostingDate datetime, CreditedInTBA smallint, CreditDate datetime,
+  Returned smallint, ReturnDate datetime, ReturnReason smallint, RetChrgPattern smallint, RetCharges money,
+  Archived smallint, ArchivedOn varchar(50), ArchiveLabel varchar(50), CopyTemporary smallint, BankName varchar(100),
+  BranchName varchar(100), City varchar(50), OccType smallint, PRIMARY KEY (Auto)
+)
+GO

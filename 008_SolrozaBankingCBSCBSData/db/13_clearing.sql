@@ -287,3 +287,85 @@ CREATE TABLE TrnClgDetails (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- CPCS bills purchase parameters per account type (dCPCSParameters).
+CREATE TABLE CPCSParameters (
+  AcType smallint NOT NULL, CurrencyCode varchar(10) NOT NULL, Margin decimal(9,4), Days1 int, Rate1 decimal(9,4),
+  Days2 int, Rate2 decimal(9,4), Days3 int, Rate3 decimal(9,4), Days4 int, Rate4 decimal(9,4), Days5 int,
+  Rate5 decimal(9,4), EntryDate datetime, EntryNode int, Opr smallint, Status smallint, PRIMARY KEY (AcType, CurrencyCode)
+)
+GO
+-- Bills purchased under CPCS (bCPCSBills).
+CREATE TABLE CPCSBills (
+  AutoNo int NOT NULL, BranchCode int, CPCSAcNo numeric(18,0), BillNo varchar(30), BillAmount money,
+  BillDate datetime, SupplierCode int, ChequeNo int, ChequeDate datetime, NoOfDays int, MarginPer money,
+  MarginAmount money, PurchaseAmount money, DueDate datetime, EntryOpr int, EntryDate datetime, EntryNode int,
+  AuthoOpr int, AuthoNode int, AuthoDate datetime, Status smallint, Authorised smallint, PaymentDate datetime,
+  PaymentOpr int, PaymentNode int, ReceiveDate datetime, ReceiveOpr int, ReceiveNode int, PaymentBranchCode int,
+  PaymentDailyAuto int, PaymentScrollID int, PaymentTDBatchID int, ReceiveBranchCode int, ReceiveDailyAuto int,
+  ReceiveScrollID int, ReceiveTDBatchID int, IntDays int, IntRate money, IntAmount money, PRIMARY KEY (AutoNo)
+)
+GO
+-- CPCS account to current account mapping (dCPCSAccountsMapping).
+CREATE TABLE CPCSAccountsMapping (
+  CPCSAcNo numeric(18,0) NOT NULL, CurrentAcNo numeric(18,0), EntryDate datetime, EntryNode int, Opr smallint,
+  Status smallint, PRIMARY KEY (CPCSAcNo)
+)
+GO
+-- Inward cheques received from the clearing house (dChequesRecdClgHouse).
+CREATE TABLE ChequesRecdClgHouse (
+  Auto int NOT NULL, EntryBranchCode int, CityCode smallint, ClgDate datetime, ClgType smallint, NoofCheques int,
+  Amount money, Operator int, Supervisor int, Authorised smallint, Status smallint, Send smallint, SendOpr int,
+  MICRFileName varchar(100), BankWiseEntryGenerated smallint, BranchWiseEntryGenerated smallint,
+  BranchWiseDataDispatched smallint, FileWithHdrFtr smallint, FileWithFiller smallint, ClgHouseID int, BankCode int,
+  ColOwnBrCd varchar(50), PRIMARY KEY (Auto)
+)
+GO
+-- Cheque images and details for CTS clearing (dCTSDetails).
+CREATE TABLE CTSDetails (
+  Auto int NOT NULL, BCBCode int, BankCode smallint, CityCode smallint, BrCode smallint, FrontImgSize int,
+  FrontImgDate datetime, FrontImgFileName varchar(100), FrontImageType smallint, BackImgSize int,
+  BackImgDate datetime, BackImgFileName varchar(100), BackImageType smallint, Varified smallint,
+  ImportedBy varchar(50), Exported smallint, ExportDate datetime, ExportBy varchar(50), Status smallint,
+  PayeeAcNo numeric(18,0), Archived smallint, ArchivedOn varchar(50), ArchiveLabel varchar(50), CurrencyAmount money,
+  CurrencyRate decimal(15,6), CurrencyCode varchar(10), FrontSideComputedHash varchar(50),
+  BackSideComputedHash varchar(50), DrCurrencyAmount money, DrCurrencyCode int, CrCurrencyAmount money,
+  crCurrencycode int, slipBookingAuto varchar(50), SlipBookingBatchAuto int, PRIMARY KEY (Auto)
+)
+GO
+-- CTS file numbers handed out (customerData).
+CREATE TABLE CTSFilIdSequenceid (
+  FileId int, SequenceId int, GeneratedFileName varchar(100), GeneratedTime datetime, Opr smallint
+)
+GO
+-- CTS cheque images returned (dClearingTransactions).
+CREATE TABLE CTSChqImage1113 (
+  Auto int, ReturnDate datetime, ReturnReason varchar(200)
+)
+GO
+-- CTS clearing items (dCTSTransactions).
+CREATE TABLE CTSTransactions (
+  Auto int NOT NULL, BatchId int, FileId int, CreationDate datetime, BranchCode int, WorkingDate datetime,
+  CTSFileType smallint, ItemSeqNum int, BOFDRouttNo int, BOFDBusDate datetime, DepositorAcNo numeric(18,0),
+  ChequeNo int, PayorBankRoutNo int, TransCode smallint, Amount money, ClgDate datetime, DraweeAcNo numeric(18,0),
+  NumOfImageViews smallint, IFSC varchar(50), ReturnReason int, Opr smallint, EntryTime datetime, Status smallint,
+  EntryNode int, FileName varchar(200), IsProcessed smallint, ProcessBy int, Processtime datetime, ProcessNode int,
+  RefAuto int, RefBranchCode int, RefDate datetime, Remarks varchar(255), PRIMARY KEY (Auto)
+)
+GO
+-- Cheques returned by the clearing house (dChqReturnFromRBI).
+CREATE TABLE ChqReturnFromRBI (
+  Auto int NOT NULL, ReturnDate datetime, BranchCode int, BCBCode int, ChqNo int, ChqDate datetime, Amount money,
+  Returned smallint, RetReasonCode smallint, RetReason varchar(100), Opr smallint, Spr smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- CTS cheque image files (dctsimgdetails).
+CREATE TABLE ctsimgdetails (
+  Auto int NOT NULL, MasterID int, FrontSide varchar(50), BackSide varchar(50), PRIMARY KEY (Auto)
+)
+GO
+-- CTS return reasons per language (dReturnReason).
+CREATE TABLE CTSReturnReason (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, ReasonHead varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO

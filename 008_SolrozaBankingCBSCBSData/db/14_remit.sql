@@ -470,3 +470,88 @@ CREATE TABLE RemitTransaction (
   PRIMARY KEY (BranchCode, BatchNo)
 )
 GO
+
+-- Banks whose drafts the bank issues or pays as agent (bConstituentBank).
+CREATE TABLE ConstituentBank (
+  BankCode int NOT NULL, Acno numeric(18,0), Name varchar(100), Address1 varchar(100), Address2 varchar(100),
+  Address3 varchar(100), City varchar(50), State varchar(50), Pin varchar(10), Phone1 varchar(50),
+  Phone2 varchar(50), Fax varchar(20), Telex varchar(50), Telegraph varchar(50), Email varchar(100),
+  AlphaCode varchar(20), CityCode smallint, RBIClgCode int, RBICode int, DDIssueBankLimit money,
+  ChargesPatternNo int, GLAcNo numeric(18,0), DDPrint smallint, PrtName varchar(100), AdviceAlpha varchar(6),
+  Status tinyint, Authorised tinyint, AdviceNo int, LastAdviceDate datetime, MinBal money,
+  LimitOnSingleDDIssue money, LimitOnSingleDDPay money, OutwardBillsYN smallint, InwardBillsYN smallint,
+  TTIssueYN smallint, TTPayYN smallint, LimitOnSingleTTIssue money, LimitOnSingleTTPay money, TTChargesPattern int,
+  CommRecPLAc numeric(18,0), CommPayPLAc numeric(18,0), ExchangeRecPLAc numeric(18,0), ExchangePayPLAc numeric(18,0),
+  PanToCashAmount money, ProtectionNoYN smallint, BrwiseLimitChkYN smallint, Supervisor int,
+  AuthorisationDate datetime, Operator int, DDPrintFile varchar(50), DDAsciiFile varchar(50), IsNodal tinyint,
+  PayableAtPar smallint, InstrumentAlpha varchar(6), InstrumentNo varchar(50), DDBCPrintReq smallint,
+  ApexBankCode int, IsMas tinyint, PRIMARY KEY (BankCode)
+)
+GO
+-- Branches of a constituent bank (bConstituentBranch).
+CREATE TABLE ConstituentBranch (
+  CBCode int NOT NULL, CBrCode int NOT NULL, Name varchar(100), Address1 varchar(100), Acno numeric(18,0),
+  Address2 varchar(100), Address3 varchar(100), City varchar(50), State varchar(50), Pin varchar(10),
+  Phone1 varchar(50), Phone2 varchar(50), Fax varchar(20), Telex varchar(50), Telegraph varchar(50),
+  Email varchar(100), AlphaCode varchar(20), CityCode int, RBIClgCode int, RBICode int, InstrumentAlpha varchar(6),
+  InstrumentNo varchar(50), AdviceAlpha varchar(6), AdviceNo int, CommencementDate datetime, Status smallint,
+  Supervisor int, Authorised smallint, AuthorisationDate datetime, Operator int, IsMas tinyint, KeyNo int,
+  MasCode int, PRIMARY KEY (CBCode, CBrCode)
+)
+GO
+-- External (bulk credit) files taken in (dExternalFileHdr).
+CREATE TABLE ExternalFileHdr (
+  Auto int NOT NULL, BranchCode int, FileName varchar(200), ImportDate datetime, TotalRecords int,
+  TotalCreditAmt money, TotalDebitAmt money, Operator int, Supervisor int, TerminalID int, Authorised smallint,
+  Status smallint, ContraAcno numeric(18,0), TDBatchNumber int, PRIMARY KEY (Auto)
+)
+GO
+-- ECS entries refused when a file was taken in (bECSRBIINVALIDTRANS).
+CREATE TABLE ECSRBIINVALIDTRANS (
+  Auto int NOT NULL, ECSFileAuto int, ECSTransDate datetime, ECSTransCode smallint, ECSTransAmount money,
+  LedgerNo int, DestAcHolder varchar(50), DestAcType int, DestAcno numeric(18,0), DestSortCode int,
+  UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50), ItemSeqNo varchar(20),
+  CheckSum varchar(50), UserShortName varchar(100), Status smallint, Authorised smallint, Operator int,
+  Supervisor int, Reason varchar(100), BranchCode int, Indicator smallint, PRIMARY KEY (Auto)
+)
+GO
+-- The entries of an external file (dExternalFileDtl).
+CREATE TABLE ExternalFileDtl (
+  ExtFileHdrAuto int NOT NULL, Srno int NOT NULL, BranchCode int, Acno numeric(18,0), ValueDate datetime,
+  Amount money, RefNo varchar(30), PartyName varchar(100), Particulars varchar(200), LocationID int,
+  CurrencyCode varchar(10), ImportDate datetime, Authorised smallint, Status smallint, Operator int, Supervisor int,
+  ParticularLoc varchar(100), TDBatchNumber int, PRIMARY KEY (ExtFileHdrAuto, Srno)
+)
+GO
+-- Users of a constituent bank (dConstituentUsers).
+CREATE TABLE ConstituentUsers (
+  BankCode int NOT NULL, UserID varchar(20) NOT NULL, Name varchar(100), Operator int, Supervisor int,
+  Authorised smallint, Status smallint, Sign image, Photo image, PRIMARY KEY (BankCode, UserID)
+)
+GO
+-- ECS mandates of a client (dECSClientMaster).
+CREATE TABLE ECSClientMaster (
+  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), UserNumber numeric(18,0), ECSTransAmount money,
+  ECSFirstTrnDate datetime, ECSTotalInst int, LedgerNo int, UserName varchar(100), UserDebit varchar(50),
+  DestAcType int, DestAcno numeric(18,0), DestSortCode int, DestAcHolder varchar(50), Status smallint,
+  Authorised smallint, Operator int, Supervisor int, PRIMARY KEY (Auto)
+)
+GO
+-- ECS return reasons.
+CREATE TABLE ECSReturnReason (
+  Code int NOT NULL, Descr varchar(100), PRIMARY KEY (Code)
+)
+GO
+-- ECS files taken in from the clearing house (bECSRBIFileHdr).
+CREATE TABLE ECSRBIFileHDR (
+  Auto int NOT NULL, ClgBranchCode int, FileName varchar(200), ECSTransDate datetime, FileImportDate datetime,
+  TotalRecords int, TotalAmount money, IsFileMerged smallint, Status smallint, Authorised smallint, Operator int,
+  Supervisor int, BranchCode int, PRIMARY KEY (Auto)
+)
+GO
+-- Draft stock per branch (dDDStock).
+CREATE TABLE DDStock (
+  BranchCode int NOT NULL, Startingnumber int NOT NULL, Bank smallint, StartingAlphaCode int, EndingAlphaCode int,
+  EndingNumber int, Year smallint, PRIMARY KEY (BranchCode, Startingnumber)
+)
+GO

@@ -120,3 +120,10 @@ CREATE TABLE AccountAlertParameters (
   PRIMARY KEY (AcNo, AlertCode)
 )
 GO
+
+-- Day-end sweeps from one account to another (dDayEndSweepMst).
+CREATE TABLE DayEndSweepMst (
+  Auto int NOT NULL, BranchCode int, FromAcNo numeric(18,0), ToAcNo numeric(18,0), Opr smallint, EntryTime datetime,
+  Status smallint, PRIMARY KEY (Auto)
+)
+GO

@@ -28,3 +28,14 @@ CREATE TABLE RateMaster (
   PRIMARY KEY (Acno, EffectiveDate)
 )
 GO
+
+-- Savings credit interest rate patterns by period and amount slab (bCreditRatePattern; the interest and day-begin product runs read them).
+CREATE TABLE CreditRatePattern (
+  Code smallint NOT NULL, StartingDate datetime NOT NULL, Description varchar(100), EndingDate datetime,
+  Amount1 money, Rate1 decimal(9,4), Amount2 money, Rate2 decimal(9,4), Amount3 money, Rate3 decimal(9,4),
+  Amount4 money, Rate4 decimal(9,4), Amount5 money, Rate5 decimal(9,4), Amount6 money, Rate6 decimal(9,4),
+  Amount7 money, Rate7 decimal(9,4), Amount8 money, Rate8 decimal(9,4), Amount9 money, Rate9 decimal(9,4),
+  Amount10 money, Rate10 decimal(9,4), Saving varchar(50), Currentt varchar(50), Staff smallint,
+  SeniorCitizen smallint, IslamicBanking smallint, PRIMARY KEY (Code, StartingDate)
+)
+GO

@@ -270,3 +270,25 @@ CREATE TABLE LoanPreCloser (
   Status smallint
 )
 GO
+
+-- Member banks of a consortium loan (dConsortiumLoanDtl).
+CREATE TABLE ConsortiumLoanDtl (
+  Auto int NOT NULL, Acno numeric(18,0), Authorised smallint, BankName varchar(100), Address1 varchar(100),
+  Address2 varchar(100), City varchar(50), PinCode int, ContactPerson varchar(50), EmailID varchar(100),
+  ContactNo varchar(30), LoanGiven money, Opr smallint, EntryNode int, Spr smallint, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Meetings on a consortium loan (dConsortiumMeetingDtl).
+CREATE TABLE ConsortiumMeetingDtl (
+  Auto int NOT NULL, Acno numeric(18,0), Meetingdate datetime, MeetingBy varchar(50), Remarks varchar(255),
+  NextMeetingdate datetime, Opr smallint, EntryNode int, PRIMARY KEY (Auto)
+)
+GO
+-- Recovery calls on a loan account and the promises taken (dCallerWorkDetail).
+CREATE TABLE CallerWorkDetail (
+  Callid int NOT NULL, BatchId int, PhoneNo varchar(30), CallTo varchar(50), CallDate datetime, Acno numeric(18,0),
+  Calltime datetime, IsPromise smallint, NotContacted smallint, Promise1 varchar(50), Date1 datetime,
+  PromiseAmt1 money, Promise2 varchar(50), Date2 datetime, PromiseAmt2 money, Promise3 varchar(50), Date3 datetime,
+  PromiseAmt3 money, NextContactDate datetime, Remarks varchar(255), Status smallint, PRIMARY KEY (Callid)
+)
+GO

@@ -254,3 +254,21 @@ GO
 -- data whose code is a security nature).
 INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO
+
+-- A customer's securities by credit line (dCustomerSecurityMaster).
+CREATE TABLE CustomerSecurityMaster (
+  CustNo int NOT NULL, SecurityCrLineNo smallint NOT NULL, BranchCode int, SecurityBaseCode smallint,
+  SecurityCode smallint, SecurityValue money, EffectiveDate datetime, RenewalDate datetime, Margin decimal(9,4),
+  DrawingPower money, UsedAmount money, Remarks varchar(255), Status smallint, Authorised smallint, Operator int,
+  Supervisor int, EntryNode int, AuthorisationNode int, StockFreq smallint, InspFreq smallint, InspBy varchar(50),
+  InspDate datetime, InspRenewalDate datetime, IsChargesReg smallint, RegistrationDate datetime,
+  ReceiptRef varchar(50), AuthorityNature varchar(50), ShadowUsedAmt money, MaxRenesalDate datetime, PRIMARY KEY (CustNo, SecurityCrLineNo)
+)
+GO
+-- The field values of a customer security (dCustomerSecurityData).
+CREATE TABLE CustomerSecurityData (
+  CustNo int NOT NULL, SecurityCrLineNo smallint NOT NULL, SerialNumber smallint NOT NULL,
+  FieldNumber smallint NOT NULL, BranchCode int, SecurityBaseCode smallint, SecurityCode smallint,
+  Caption varchar(100), ValueV varchar(255), ValueN money, ValueD datetime, Status smallint, SecurityType smallint, PRIMARY KEY (CustNo, SecurityCrLineNo, SerialNumber, FieldNumber)
+)
+GO

@@ -634,3 +634,17 @@ CREATE TABLE TrnIncomeLekage (
   PRIMARY KEY (BranchCode, TrnDate, DailyAuto)
 )
 GO
+
+-- Due dates of OBC/OCC bills extended (dobc, docc).
+CREATE TABLE DueDateHistory (
+  BranchCode int, HistoryNo int, Type smallint, Auto int, Year smallint, OrgDueDate datetime, ExtendedDays int,
+  DueDtOperator int, IsDueDtAuthorised int, DueDtSupervisor int, DueDtChangeDt datetime, DueDtChangeNode int,
+  DueDtAuthoNode int
+)
+GO
+-- Drawers and acceptors of bills (dIBC).
+CREATE TABLE DrawerAcceptorMaster (
+  Name varchar(100), DrawerAcceptor varchar(50), Address1 varchar(100), Address2 varchar(100), Address3 varchar(100),
+  Code int
+)
+GO

@@ -219,3 +219,25 @@ CREATE TABLE STaxApplyLog (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+
+-- Commission and charge slabs of a charge pattern (bCommission).
+CREATE TABLE Commission (
+  Auto int NOT NULL, ChargesID smallint, ChgType smallint, PaternCode smallint, PaternName varchar(100),
+  Slab smallint, FromRS money, ToRS money, Flat money, Base money, Minimum money, PartOf money, Charge money,
+  Percentage money, Round smallint, Maximum money, PRIMARY KEY (Auto)
+)
+GO
+-- Commitment charges on unused limits (bChargeCalc).
+CREATE TABLE CommitmentChg (
+  Status smallint, Acno numeric(18,0), NextReviewDate datetime, BaseType smallint, LimitNumber smallint,
+  OtherChgPattern varchar(50), ChargesType varchar(10), AcType smallint, ReviewDate datetime, TrnDate datetime,
+  BranchCode int, Limit money, MinAmtOfInt money, IntRate numeric(10,4), Actualint varchar(50),
+  ReceivedInt varchar(50)
+)
+GO
+-- Direct charges and their PL heads (dTrnDirectChargesMst).
+CREATE TABLE DirectChargesMst (
+  Auto int NOT NULL, ChargesNo smallint, Charges money, PLAcNo numeric(18,0), Opr smallint, EntryTime datetime,
+  Status smallint, PRIMARY KEY (Auto)
+)
+GO

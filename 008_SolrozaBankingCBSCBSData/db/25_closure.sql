@@ -203,3 +203,10 @@ IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (Ac
 GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
 GO
+
+-- Documents not received for a loan limit (dDocumentNotRecvLog).
+CREATE TABLE DocumentNotRecvLog (
+  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), SecurityNature varchar(50), LimitNo smallint,
+  DocumentCode int, EntryDate datetime, Reason varchar(100), PRIMARY KEY (Auto)
+)
+GO

@@ -339,3 +339,31 @@ CREATE TABLE YearEndDates (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Foreign currency sold (bFriTrans).
+CREATE TABLE CurrencySales (
+  TrnDate datetime, Auto int, Amount money, ScrollID int, VoucherPosting varchar(50), BranchCode int,
+  CurrencyCode varchar(10), DailyAuto int, SalesAmount money, SalesCurrencyAmount money, ProfitLoss varchar(50),
+  SalCurrencyCode int, ToCurrency varchar(50)
+)
+GO
+-- Foreign currency bought (bFriTrans).
+CREATE TABLE CurrencyPurchase (
+  VoucherPosting varchar(50), CurrencyCode varchar(10), Auto int
+)
+GO
+-- Foreign currency sales matched against purchases (dFriTrans).
+CREATE TABLE CurrencyPurSaleMapping (
+  PurAmount money, SalAmount money, SalAuto int, PurchaseRate decimal(15,6), SalesRate decimal(15,6), PurAuto int
+)
+GO
+-- The batch number of the day begin vouchers per date (dBankParameters).
+CREATE TABLE DayBeginTDBatchNumber (
+  TrnDate datetime, TDBatchNumber int
+)
+GO
+-- Day book totals saved at the branch day end (dBranchDayEnd).
+CREATE TABLE DayBookTotals (
+  BranchCode int, TransactionDate datetime, WorkingDate datetime
+)
+GO

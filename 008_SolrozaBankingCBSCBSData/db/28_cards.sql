@@ -464,3 +464,65 @@ CREATE TABLE IBTrnLmtMaster (
   PRIMARY KEY (UserId, AcNo)
 )
 GO
+
+-- Card transactions read from a card switch file (dCardTrnDetailFile).
+CREATE TABLE CardTrnDetailFile (
+  AutoNo int NOT NULL, HeaderAutoNo int, ClientBranch int, CounterBankAccount int, InstitutionNumber bigint,
+  AccountNumber numeric(20,0), RecordDate datetime, TransactionSlip int, AuthorizationNo int,
+  CardNumber numeric(20,0), TransactionDate datetime, DB_Cr_Indicator int, MerchantName varchar(100),
+  MerchantCity varchar(50), MerchantCountry int, TransactionType int, TransactionClass int, TransactionCategory int,
+  TransactionSource int, TRansactionAmount money, TransactionCurrency int, AccountingAmount money,
+  AccountCurrency int, ScrollID int, TDBatchNumber int, TrnDate datetime, Status smallint, Supervisor int,
+  AuthoNode int, AuthorisedTime datetime, Remarks varchar(255), IsProcessed smallint, ProcessDate datetime,
+  ProcessBy int, Processtime datetime, ProcessNode int, AuditAuto int, PRIMARY KEY (AutoNo)
+)
+GO
+-- Code tables of the card request file (dCustomerCardRequest).
+CREATE TABLE CustomerCardTables (
+  Description varchar(100), TableCode smallint, Code int, TableName varchar(50), CBSTableName varchar(100),
+  CBSFieldName varchar(100), CBSTableCode int
+)
+GO
+-- Card switch files taken in (dCardTrnHeaderFile).
+CREATE TABLE CardTrnHeaderFile (
+  AutoNo int NOT NULL, FileLabel varchar(50), SequenceNumber int, NoOfTransactions int, RecordDate datetime,
+  Identifier varchar(50), TotalAmount money, TrnDate datetime, FileName varchar(200), EntryOpr int,
+  EntryTime datetime, EntryNode int, FileCategory smallint, PRIMARY KEY (AutoNo)
+)
+GO
+-- Card types per language.
+CREATE TABLE CardType (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- A customer's cards (dCustomerCardMaster).
+CREATE TABLE CustomerCardMaster (
+  CustNo int NOT NULL, Code smallint NOT NULL, BranchCode int, CardNature smallint, CardType smallint,
+  BankType smallint, CardNumber numeric(20,0), CardIssueDate datetime, CardExpiryDate datetime, CreditLimit money,
+  CashLimit money, Operator int, Supervisor int, Authorised smallint, Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (CustNo, Code)
+)
+GO
+-- Card request files made (dCustomerCardReqFiles).
+CREATE TABLE CustomerCardReqFiles (
+  Auto int NOT NULL, CardCategory smallint, RequestType smallint, CreatedFileName varchar(100), FromCustNo int,
+  ToCustNo int, FromDate datetime, ToDate datetime, FromRecNo int, ToRecNo int, CreationOpr int,
+  CreationTime datetime, WorkingDate datetime, SequenceNo int, PRIMARY KEY (Auto)
+)
+GO
+-- Internet and mobile banking limits (bCustNetBankLimits).
+CREATE TABLE CustNetBankLimits (
+  BaseType smallint NOT NULL, Description varchar(100) NOT NULL, CurrencyCode varchar(10) NOT NULL,
+  DailyTrnLimit int, DailyAmountLimit money, MobDailyTrnLimit int, MobDailyAmountLimit money,
+  WeeklyAmountLimit money, MonthlyAmountLimit money, YearlyAmountLimit money, MobWeeklyAmountLimit money,
+  MobMonthlyAmountLimit money, MobYearlyAmountLimit money, PRIMARY KEY (BaseType, Description, CurrencyCode)
+)
+GO
+-- Cards reported lost (dCustomerCardLostDetails).
+CREATE TABLE CustomerCardLostDetails (
+  Auto int NOT NULL, TrnDate datetime, CustNo int, BranchCode int, Acno numeric(18,0), CardNo numeric(20,0),
+  PrimaryAddOn smallint, BasicCardNo numeric(20,0), VIPFlag smallint, OwnerCode smallint, StartDate datetime,
+  ExpiryDate datetime, EmbossedName varchar(100), CardType smallint, ProductCode smallint, DeliveryDate datetime,
+  LostDate datetime, LostReasion smallint, Particulars varchar(200), Operator int, EntryTime datetime, EntryNode int,
+  Authorised smallint, Supervisor int, AuthorisedTime datetime, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
+)
+GO

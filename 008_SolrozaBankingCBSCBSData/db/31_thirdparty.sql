@@ -138,3 +138,173 @@ CREATE TABLE CommemoRativeMst (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Bids received against a capital note issue (dCapitalNoteBidRec).
+CREATE TABLE CapitalNoteBidRec (
+  Auto int NOT NULL, CapNoteAuto int, BidderAcno numeric(18,0), Amount1 money, Rate1 decimal(9,4), Amount2 money,
+  Rate2 decimal(9,4), RecDate datetime, FinalAmount1 money, Finalrate1 decimal(9,4), FinalAmount2 money,
+  FinalRate2 decimal(9,4), FormNo int, Remarks varchar(255), Status smallint, Operator int, Supervisor int,
+  BidEntryDate datetime, Name varchar(100), DepositAcno1 numeric(18,0), Depositacno2 numeric(18,0),
+  DepositNo1 smallint, DepositNo2 smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Depository (DP) clients (bDPClientMaster).
+CREATE TABLE DPClientMaster (
+  Auto int NOT NULL, DPid varchar(20), ClientId int, ClientName varchar(100), JointName1 varchar(100),
+  JointName2 varchar(100), UserDeptWiseAutho smallint, ClientType smallint, ClientSubType smallint,
+  ActivationDate datetime, Category smallint, FatherName varchar(100), ShortName varchar(10), Add1 varchar(100),
+  Add2 varchar(100), Add3 varchar(100), City varchar(50), Pin varchar(10), Gender smallint, Phone1 varchar(50),
+  Phone2 varchar(50), CellPhone varchar(30), FaxNo varchar(20), EmailID varchar(100), Pan varchar(20),
+  BirthDate datetime, SMSAlert tinyint, OAdd1 varchar(50), OAdd2 varchar(50), OAdd3 varchar(50), OCity varchar(50),
+  OPin varchar(50), OPhone varchar(20), OFax varchar(50), Occupation int, IsJoint tinyint, JointCust1 int,
+  JointCust2 int, JointBirthDate1 datetime, JointBirthDate2 datetime, IsNominee tinyint, NomName varchar(100),
+  NomBirthDate datetime, NomRelation smallint, NAdd1 varchar(50), NAdd2 varchar(50), NAdd3 varchar(50),
+  NCity varchar(50), NPin varchar(50), POAGiven tinyint, Password varchar(50), BankAcType smallint,
+  BankAcNo numeric(20,0), BankName varchar(100), BAdd1 varchar(50), BAdd2 varchar(50), BAdd3 varchar(50),
+  BCity varchar(50), BPin varchar(50), MICRCode int, RBIRefNo int, RBIApprovalDate datetime, SEBIRegNo int,
+  Document1 int, Document2 int, Document3 int, Status smallint, Authorised smallint, EntryOpr smallint,
+  EntrySpr smallint, EntryNode smallint, EntryDate datetime, EntryAuthoNode smallint, EntryAuthoDate datetime,
+  CorrOpr smallint, CorrSpr smallint, CorrNode smallint, CorrDate datetime, CorrAuthoNode smallint,
+  CorrAuthoDate datetime, ClosingOpr smallint, ClosingSpr smallint, ClosingNode smallint, ClosingDate datetime,
+  ClosingAuthoNode smallint, ClosingAuthoDate datetime, StatusReason int, StatusChangeDate datetime, CustNo int, PRIMARY KEY (Auto)
+)
+GO
+-- Capital note issues (bCapitalNoteIssue).
+CREATE TABLE CapitalNoteIssue (
+  Auto int NOT NULL, CurrencyCode varchar(10), AcType smallint, IssueDate datetime, EndDate datetime,
+  IssueAmount money, Remarks varchar(255), Status smallint, EntryDate datetime, Opr smallint, IsExpired smallint,
+  RateType tinyint, Acno numeric(18,0), Amount money, Rate decimal(9,4), Processed smallint, DiscountAmount money,
+  InterestAmount money, AcName varchar(100), PRIMARY KEY (Auto)
+)
+GO
+-- Shares bought and sold under PIS for a customer (dCustPISTransaction).
+CREATE TABLE CustPISTransaction (
+  Auto int NOT NULL, DailyAuto int, TrnDate datetime, BranchCode int, SelPurc smallint, ScriptCode varchar(20),
+  CustomerCode int, LECNo int, LECDate datetime, RefrenceNo int, Remarks varchar(255), Qty int, Rate money,
+  TransactionCode smallint, Opr smallint, EntryTime datetime, Node smallint, Spr smallint, AuthoTime datetime,
+  AuthoNode smallint, Authorised smallint, Status smallint, Amount money, Balance money, PISAuto int,
+  PurchaseDate datetime, SellingDate datetime, HoldDays int, PurchaseRate money, SellingRate money, ProfitLoss money, PRIMARY KEY (Auto)
+)
+GO
+-- Commemorative coin stock per branch and teller (dCommemoStockDtl).
+CREATE TABLE CommemoStockDtl (
+  Auto int NOT NULL, CommemoCode int, BranchCode int, Received int, Issue int, Balance int, TellerCode int, Lost int, PRIMARY KEY (Auto)
+)
+GO
+-- A customer's PIS (portfolio investment) details (bCustomerPISDetails).
+CREATE TABLE CustomerPISDetails (
+  CustNo int NOT NULL, BranchCode int, NriOcbCode int, InvestorType smallint, Broker smallint,
+  PlaceIncorporation varchar(50), DateIncorporation datetime, PaidupCapital money, PaidupCurrency varchar(50),
+  BankRefNo int, Remarks varchar(255), Status smallint, Authorised smallint, Operator int, Supervisor int,
+  EntryNode int, EntryTime datetime, AuthoNode int, AuthoDateTime datetime, DPType smallint, DPid varchar(20),
+  ClientId numeric(18,0), Acno numeric(18,0), PRIMARY KEY (CustNo)
+)
+GO
+-- DP client holdings per script (dClientStockMaster).
+CREATE TABLE ClientStockMaster (
+  Auto int NOT NULL, TerminalType int, BranchCode int, DPid varchar(20), ClientId numeric(18,0), Exchange int,
+  ScriptCode varchar(20), ISINNo varchar(20), NoofShares int, Status smallint, EntryOpr int, EntrySpr int,
+  EntryDate datetime, Authorised smallint, EntryNode int, LockedIn smallint, LockedPeriod smallint,
+  LockedFromDate datetime, LockReleaseDate datetime, InvestmentDate datetime, StockType int, FolioNo int,
+  CorrOpr int, CorrSpr int, CorrAuthorised smallint, CorrNode int, Rate numeric(18,2), PRIMARY KEY (Auto)
+)
+GO
+-- DP client sub-types per language.
+CREATE TABLE ClientSubType (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), ClientType smallint, PRIMARY KEY (Code, LangId)
+)
+GO
+-- Commemorative coins despatched to a branch (dCommBranchInWard).
+CREATE TABLE CommBranchInWard (
+  Auto int NOT NULL, CommemoCode int, BranchCode int, NoOfUnits int, DespatchBy varchar(50), DespatchDate datetime,
+  EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
+  Status smallint, TellerCode int, Indicator smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Depository participants (bDPMaster).
+CREATE TABLE DPMaster (
+  DPid varchar(20) NOT NULL, DPType int, DPName varchar(100), Location smallint, Status smallint, Add1 varchar(100),
+  Add2 varchar(100), Add3 varchar(100), Pin varchar(10), LastClientId int, PRIMARY KEY (DPid)
+)
+GO
+-- DP client category types per language.
+CREATE TABLE CategoryType (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- Share transfers between DP clients (dClientShareTrans).
+CREATE TABLE ClientShareTrans (
+  Auto int NOT NULL, TrnDate datetime, BranchCode int, TerminalType smallint, CrDr smallint, SDPID varchar(20),
+  SClientId numeric(18,0), OffMarket smallint, SettlementDate datetime, SettlementNo varchar(30), BDPId varchar(20),
+  BClientID numeric(18,0), BatchId int, Status smallint, EntryOpr smallint, EntrySpr smallint, Authorised smallint,
+  EntryNode smallint, EntryDate datetime, Particulars varchar(200), Dailytrndate datetime, DailyTrnAuto int,
+  TDBatchID int, BatchNo int, StockExchg varchar(50), ExchangeParkingGLAcno numeric(18,0),
+  ExchangeBrokeragePLAcno numeric(18,0), BuyBrokerageRate numeric(10,4), PRIMARY KEY (Auto)
+)
+GO
+-- Capital note bidders (dCapitalBidderMst).
+CREATE TABLE CapitalBidderMst (
+  Auto int NOT NULL, Acno numeric(18,0), Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Commemorative coins lost (dCommemoStockLost).
+CREATE TABLE CommemoStockLost (
+  Auto int NOT NULL, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
+  EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
+  Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Commemorative coins received (bcommemoStockReceived).
+CREATE TABLE commemoStockReceived (
+  Auto int NOT NULL, CommemoCode int, BranchCode int, ReceivedDate datetime, NoOfUnits int, Opr smallint,
+  EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
+  Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Commemorative coins returned (dCommemoStockReturn).
+CREATE TABLE CommemoStockReturn (
+  Auto int NOT NULL, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
+  EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
+  Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Insurance companies (reports join InsCompCode).
+CREATE TABLE Company (
+  Code int NOT NULL, Description varchar(100), PRIMARY KEY (Code)
+)
+GO
+-- Opening DP holdings per client and script (dClientShareTrans).
+CREATE TABLE ClientStockOpBal (
+  Qty int, ScriptCode varchar(20), DPid varchar(20), ClientId numeric(18,0), TrnDate datetime
+)
+GO
+-- Commemorative coins sold to customers (dCommemoCustIsuueTrn).
+CREATE TABLE CommemoCustIsuueTrn (
+  Auto int NOT NULL, DailyAuto int, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int,
+  FaceValue money, SellValue money, Amount money, InComeAmount money, Opr smallint, EntryTime datetime,
+  EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- A customer's PIS holding per script (dCustScriptBalanceMst).
+CREATE TABLE CustScriptBalanceMst (
+  Auto int NOT NULL, PISAuto int, CustomerCode int, TrnDate datetime, ScriptCode varchar(20), Qty int,
+  PurchaseRate money, Balance money, PRIMARY KEY (Auto)
+)
+GO
+-- Stock exchanges a script is listed on (bClientShareTrans).
+CREATE TABLE ExchangeDetails (
+  ScriptCode varchar(20), StockExchg varchar(50), ExchangeCode int
+)
+GO
+-- The scripts of a share transfer (dClientShareTrans).
+CREATE TABLE ClientShareTransDet (
+  Auto int NOT NULL, Srno int, TransAuto int, TrnDate datetime, BranchCode int, ScriptCode varchar(20),
+  ISINNo varchar(20), Qty int, Status smallint, EntryOpr smallint, EntrySpr smallint, BatchId int,
+  TriggerPrice numeric(18,2), LimitPrice numeric(18,2), PRIMARY KEY (Auto)
+)
+GO
+-- DP client types per language.
+CREATE TABLE ClientType (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO

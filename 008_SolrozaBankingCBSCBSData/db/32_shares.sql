@@ -90,3 +90,14 @@ CREATE TABLE SecurityNature (
   PRIMARY KEY (Code)
 )
 GO
+
+-- GL heads of a society deposit sub-group (dDepositSubMap).
+CREATE TABLE depositsubmap (
+  GrpCode int, GlPlAcNo numeric(18,0)
+)
+GO
+-- Society deposit main groups (dDepositMainMap).
+CREATE TABLE DepositMainMap (
+  GrpCode int NOT NULL, grpname varchar(100), PRIMARY KEY (GrpCode)
+)
+GO

@@ -251,3 +251,14 @@ IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
   PRIMARY KEY (Acno, DepositNumber, TrnDate)
 )
 GO
+
+-- Cash flow parameters (bcashflowparameter).
+CREATE TABLE cashflowparameter (
+  Code int NOT NULL, Auto int, CodeType tinyint, January money, February money, March money, April money, May money,
+  June money, July money, August money, September money, October money, November money, December money,
+  Account1 numeric(18,0), Account2 numeric(18,0), Account3 numeric(18,0), Account4 numeric(18,0),
+  Account5 numeric(18,0), ReceiptPayment smallint, JanuaryAmt money, FebruaryAmt money, MarchAmt money,
+  AprilAmt money, MayAmt money, JuneAmt money, JulyAmt money, AugustAmt money, SeptemberAmt money, OctoberAmt money,
+  NovemberAmt money, DecemberAmt money, Description varchar(100), PRIMARY KEY (Code)
+)
+GO

@@ -24,3 +24,61 @@ CREATE TABLE RequestQueue (
   ApplicantPinCode numeric(10,0), ApplicantBirthDate datetime
 )
 GO
+
+-- Customer queries and complaints and their solving (dClientQueryMst).
+CREATE TABLE CLIENTQUERYMST (
+  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), CustomerNo int, Remarks varchar(255),
+  EntryDateTime datetime, EntryNode int, QueryDate datetime, SolveDate datetime, Opr smallint, SolveBy varchar(50),
+  OptionId smallint, BankOfficer int, BankManager int, BankCompliance varchar(50), Status smallint, DeleteBy int,
+  DeleteDate datetime, InspAuto int, AuditType smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Courier companies (dCourierMaster).
+CREATE TABLE CourierMaster (
+  Code int NOT NULL, CompanyName varchar(100), WebAddress varchar(100), EntryOpr int, EntryNode int, Status smallint,
+  CorrOpr int, CorrNode int, PRIMARY KEY (Code)
+)
+GO
+-- Insurance claims (dClaimRequest).
+CREATE TABLE ClaimRequest (
+  Auto int NOT NULL, ClaimNumber int, PolicyNumber int, ClaimDate datetime, Amount money, ClaimantName varchar(100),
+  DebitAccountNo numeric(18,0), ModeofPayment tinyint, IsProcess tinyint, ProcessDate datetime, Status tinyint,
+  DailyAuto int, BranchCode int, Remarks varchar(255), InsuranceType tinyint, PRIMARY KEY (Auto)
+)
+GO
+-- Branches of a courier company (dCourierBranchMaster).
+CREATE TABLE CourierBranchMaster (
+  Code int NOT NULL, BrCode int NOT NULL, BranchName varchar(100), BranchType smallint, Add1 varchar(100),
+  Add2 varchar(100), Add3 varchar(100), City varchar(50), Pin varchar(10), Phone1 varchar(50), Phone2 varchar(50),
+  Fax varchar(20), Mobile varchar(100), Email varchar(100), EntryOpr int, EntryNode int, Status smallint,
+  EntryDate datetime, CorrOpr int, CorrNode int, CorrDate datetime, PRIMARY KEY (Code, BrCode)
+)
+GO
+-- Couriers received (dCourierInward).
+CREATE TABLE CourierInward (
+  Auto int NOT NULL, BranchCode int, InwDate datetime, PODNumber int, CourierCode int, Consignor varchar(50),
+  Consignee varchar(50), NoOfPcs int, Remarks varchar(255), ChargesPaid money, EntryOpr int, EntryNode int,
+  Status smallint, EntryDate datetime, CorrOpr int, CorrNode int, CorrDate datetime, PRIMARY KEY (Auto)
+)
+GO
+-- Follow-ups on a customer query (dCLientFollowUpMst).
+CREATE TABLE CLIENTFOLLOWUPMST (
+  Auto int NOT NULL, QueryAuto int, BranchCode int, Acno numeric(18,0), CustomerNo int, FollowUpRemarks varchar(100),
+  FollowupDate datetime, FollowupBy int, PRIMARY KEY (Auto)
+)
+GO
+-- Couriers sent (dCourierOutward).
+CREATE TABLE CourierOutward (
+  CourierCode int NOT NULL, PODNo int NOT NULL, BrCode int, BranchCode int, BookingDate datetime, Origin varchar(50),
+  Destination varchar(50), ConsigneeCustNo int, ConsigneeName varchar(100), ConsigneeAdd1 varchar(50),
+  ConsigneeAdd2 varchar(50), ConsigneeCity varchar(50), ConsigneePin varchar(50), BookedBy varchar(50),
+  Couriertype smallint, NoOfPcs int, Kgs money, Gms money, Insurance tinyint, CourierChrges money, EntryOpr int,
+  EntryNode int, EntryDate datetime, Status smallint, ReceivedDate datetime, ReceivedBy varchar(50),
+  ReturnDate datetime, ReturnReason varchar(200), CorrDate datetime, CorrOpr int, CorrNode int, PRIMARY KEY (CourierCode, PODNo)
+)
+GO
+-- Courier types per language.
+CREATE TABLE Couriertype (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO

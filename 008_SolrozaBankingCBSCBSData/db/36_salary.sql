@@ -11,3 +11,71 @@ CREATE TABLE StaffSalary (
 GO
 IF OBJECT_ID('AccCheck') IS NULL CREATE TABLE AccCheck (OriginalAccNo varchar(30) NOT NULL PRIMARY KEY, NewAccNo varchar(30))
 GO
+
+-- CMS collection requests sent to a collection agent (dCMSRequestMapping).
+CREATE TABLE CMSRequestMapping (
+  BatchId int NOT NULL, RequestNo int NOT NULL, CMSAgentCode int, RequestType smallint, Operator int, Supervisor int,
+  EntryTime datetime, EntryNode int, AuthoTime datetime, AuthoNode int, Authorised smallint, Status smallint,
+  CollectionBatchId int, SendSMStoCust varchar(50), SendSMStoAgent varchar(50), WorkingDate datetime,
+  AlertBankShortName varchar(100), BankShortName varchar(100), EmailAlert smallint, Email varchar(100),
+  EmailSubject varchar(200), PRIMARY KEY (BatchId, RequestNo)
+)
+GO
+-- Deposits booked from salary (dDepositBooking).
+CREATE TABLE DepositBooking (
+  AutoNo int NOT NULL, ClgTrnBranch int, ClgTrnAuto int, ClgTrnDate datetime, BranchCode int, Status smallint,
+  Acno numeric(18,0), Scheme smallint, ReceiptNumber varchar(50), DepositAmount money, DepositDate datetime,
+  DepositSource smallint, PeriodMonth smallint, PeriodDays smallint, Dicgcfees smallint, ITCode smallint,
+  Country smallint, FEAmount money, FERate decimal(9,4), FECurrency smallint, PartWithdrawalTotal smallint,
+  PartWithdrawal money, PartwithdrawalDue money, PartwithdrawalPaid money, PartwithdrawalTax money,
+  PartWithdrawalDate datetime, PartWithrawalMaturity money, InterestIndicator smallint, InterestPattern smallint,
+  InterestRate decimal(9,4), InterestFrequency smallint, InterestAmount money, InterestProvision money,
+  InterestPaid money, ProvisionDate datetime, ProvisionDueDate datetime, InterestPaidDate datetime,
+  InterestReference smallint, MaturityAmount money, MaturityDate datetime, InstallmentFrequency smallint,
+  InstallmentAmount money, DueInstallament smallint, PaidInstallment smallint, InstallmentPaidDate datetime,
+  InstallmentDueDate datetime, PenalPattern smallint, PenalAmount money, OverDueDate datetime, ClosingAmount money,
+  ClosingDate datetime, ClosingSource smallint, FERateClosing decimal(9,4), PaymentMode smallint, Agent int,
+  Tds smallint, CummulativeTax money, YearlyTax money, FiscalAmount money, ExcessInterest money,
+  MaturityProvision money, Product money, AccumulateInterest money, TdsMaturity money, MaturityProvDate datetime,
+  OriginalDepoDate datetime, OriginalReceiptNo varchar(50), DateOfDeposit datetime, RenewalDate datetime,
+  NoOfRenewal smallint, TotalRenewal smallint, SBLinkBranchCode int, SBLinkAccount numeric(18,2), FirstDeposit money,
+  RDtoFDLinkBranchCode int, RDtoFDLinkAccount numeric(18,2), ByOldRate decimal(9,4), IntFrequency smallint,
+  FDRprinted smallint, FDRinCostody smallint, Lien smallint, LienReference smallint, InterestPayment smallint,
+  ReceiptPrintCnt smallint, LastPrintDate datetime, IsFwdChqIssued tinyint, InterestCreditToAccount numeric(18,2),
+  MaturityCrAcNo numeric(18,0), TDSFromAcNo numeric(18,0), RenewInstruction smallint, RenewalPeriodDays smallint,
+  RenewalPeriodMonth smallint, RenewWithInterest smallint, EnticipatedInterest money, EnticipatedTDS tinyint,
+  ReceiptInCustody tinyint, CustodyDate datetime, CustodyRemarks varchar(100), CustodyOperator smallint,
+  CustodySupervisor smallint, IsCustodyAuthorised tinyint, CustodyRevokeDate datetime,
+  CustodyRevokeOperator smallint, CustodyRevokeSupervisor smallint, IsCustodyRevokeAuthorised tinyint,
+  RevokeNode int, CustodyNode int, ExtConvRenInd tinyint, IntThroughECS tinyint, ECSRefAuto int,
+  FDODActivated tinyint, TDSRecoverable money, IntCrAcNo1 numeric(18,0), IntCrPerc1 money, IntCrAcNo2 numeric(18,0),
+  IntCrPerc2 money, IntCrAcNo3 numeric(18,0), IntCrPerc3 money, IntCrAcNo4 numeric(18,0), IntCrPerc4 money,
+  IntCrAcNo5 numeric(18,0), IntCrPerc5 money, MatCrAcNo1 numeric(18,0), MatCrPerc1 money, MatCrAcNo2 numeric(18,0),
+  MatCrPerc2 money, MatCrAcNo3 numeric(18,0), MatCrPerc3 money, MatCrAcNo4 numeric(18,0), MatCrPerc4 money,
+  MatCrAcNo5 numeric(18,0), MatCrPerc5 money, PostingStatus smallint, DailyAuto int, Dailytrndate datetime,
+  DepNo smallint, NomNm1 varchar(50), NomRelCd1 int, NomRelNm1 varchar(50), NomBirthDate1 datetime, NomPerc1 money,
+  NomCustNo1 int, NomNm2 varchar(50), NomRelCd2 int, NomRelNm2 varchar(50), NomBirthDate2 datetime, NomPerc2 money,
+  NomCustNo2 int, NomNm3 varchar(50), NomRelCd3 int, NomRelNm3 varchar(50), NomBirthDate3 datetime, NomPerc3 money,
+  NomCustNo3 int, NomNm4 varchar(50), NomRelCd4 int, NomRelNm4 varchar(50), NomBirthDate4 datetime, NomPerc4 money,
+  NomCustNo4 int, NomNm5 varchar(50), NomRelCd5 int, NomRelNm5 varchar(50), NomBirthDate5 datetime, NomPerc5 money,
+  NomCustNo5 int, Remarks1 varchar(100), RemarksType1 int, Remarks2 varchar(100), RemarksType2 int,
+  TenderDepositName varchar(100), RefAuto varchar(50), RefDate datetime, RefBranchCode int, LoanAcNo numeric(18,0),
+  InstructionAmount money, EntryNode int, Operator int, ChequeNumber int, CurrencyCode varchar(10),
+  InstrAmount money, LoanAcStatus smallint, LoanAcRemarks varchar(100), RefAcNo numeric(18,0), RefInstrAmount money,
+  RefInstructionAmount money, RefAcStatus smallint, RefAcRemarks varchar(100), Amount money, PRIMARY KEY (AutoNo)
+)
+GO
+-- CMS collection agents mapped to accounts (cMasters).
+CREATE TABLE CMSCollAgentMapping (
+  Auto int NOT NULL, CollectionAgentCode int, BatchId int, CBSAcNo numeric(18,0), MapIndicator smallint,
+  MappingNo int, Operator int, Supervisor int, EntryTime datetime, EntryNode smallint, AuthoTime datetime,
+  AuthoNode smallint, Authorised smallint, Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Cities a CMS collection agent serves (bCMSCollAgentCityMap).
+CREATE TABLE CMSCollAgentCityMap (
+  CollectionAgentCode int NOT NULL, CityCode int NOT NULL, Operator int, Supervisor int, EntryNode int,
+  EntryTime datetime, AuthoNode int, AuthoTime datetime, Authorised smallint, Status smallint, CorrectionOpr int,
+  CorrectionSpr int, UserDeptWiseAutho smallint, PRIMARY KEY (CollectionAgentCode, CityCode)
+)
+GO
