@@ -1048,3 +1048,14 @@ CREATE TABLE Caste (
   Code int NOT NULL, CDescr varchar(100), ReligionCode int, PRIMARY KEY (Code)
 )
 GO
+-- Customer numbers mapped from an old number to a new one; dCustomer marks them done (Status 1).
+CREATE TABLE CustUpdateMapping (
+  OldCustNo int, NewCustNo int, Status smallint
+)
+GO
+-- CAMS accounts and the customer they belong to (dLoanDepositPara reads by AcNo; dCustomer repoints
+-- CustomerNumber when customers are merged).
+CREATE TABLE CAMSAccountMaster (
+  AcNo numeric(18,0), CustomerNumber int
+)
+GO

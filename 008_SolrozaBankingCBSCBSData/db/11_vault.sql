@@ -139,13 +139,24 @@ CREATE TABLE Coinmaster (
   c1 int, c2 int, C5 int, C10 int, cOther int, cothAmt money
 )
 GO
--- Cash-in-transit alerts (dTrnCashIntransit).
+-- Cash-in-transit alerts (dTrnCashIntransit.InsertAlert writes its values by position, in this order).
 CREATE TABLE CashInTransitAlert (
-  BranchCode int, Opr smallint
+  Auto bigint NOT NULL, BranchCode int, Acno numeric(18,0), TrnType smallint, CashInAmt money, TransactionLimit money,
+  InsuranceLimit money, ExcessCashInAmt money, EntryTime datetime, Opr int, CurrencyCode varchar(10),
+  CashierTranScrollId int, DailyAuto int, WorkingDate datetime, PRIMARY KEY (Auto)
 )
 GO
 -- Cash-in-transit limits per currency (bCashInTransitParameter).
 CREATE TABLE CashInTransitParameter (
   Auto int NOT NULL, TransactionLimit money, InsuranceLimit money, CurrencyCode varchar(10), PRIMARY KEY (Auto)
+)
+GO
+-- A currency chest's day balance by denomination, notes and coins (bCurrencyChestBalance).
+CREATE TABLE CurrencyChestBalance (
+  TrnDate datetime NOT NULL, OpBalance money, P1 int, P2 int, P5 int, P10 int, P20 int, P50 int, P100 int,
+  P500 int, P1000 int, PC1 int, PC2 int, PC5 int, PC10 int, PCother int, PCOthAmt money, TotalDeposit money,
+  TotalWithdrawal money, Closingbalance money, Bal1 int, Bal2 int, Bal5 int, Bal10 int, Bal20 int, Bal50 int,
+  Bal100 int, Bal500 int, Bal1000 int, BalC1 int, BalC2 int, BalC5 int, BalC10 int, BalCother int,
+  BalCOthAmt money, PRIMARY KEY (TrnDate)
 )
 GO

@@ -555,3 +555,13 @@ CREATE TABLE DDStock (
   EndingNumber int, Year smallint, PRIMARY KEY (BranchCode, Startingnumber)
 )
 GO
+-- Drafts paid and not yet authorised (the draft pick list leaves them out).
+CREATE TABLE ddpaidunauthorised (
+  BranchCode int, InstrumentAlpha varchar(6), InstrumentNumber int
+)
+GO
+-- ECS entries of sub-member banks (dInwardClearingFile numbers Auto).
+CREATE TABLE ECSRBIFileDtlSubMember (
+  Auto int NOT NULL, ECSTransDate datetime, ECSTransCode smallint, PRIMARY KEY (Auto)
+)
+GO

@@ -121,3 +121,10 @@ CREATE TABLE DepositRatePatternFixedFloat (
   month8 smallint, month9 smallint, month10 smallint, Status smallint, PRIMARY KEY (Auto)
 )
 GO
+-- Deposits of an account that may be renewed (dDepositmaster.GetDepositRenewableList).
+CREATE TABLE DepositRenewList (
+  Acno numeric(18,0), DepositNumber smallint, Scheme smallint, Name varchar(100), DepositDate datetime,
+  DepositAmount money, MaturityDate datetime, MaturityAmount money, Status smallint, InterestAmount money,
+  InterestPaid money, ReceiptNumber varchar(50)
+)
+GO

@@ -340,16 +340,22 @@ CREATE TABLE YearEndDates (
 )
 GO
 
--- Foreign currency sold (bFriTrans).
+-- Foreign currency sold (dFriTrans): Auto is numbered by the server (the code sets it on Oracle only).
 CREATE TABLE CurrencySales (
-  TrnDate datetime, Auto int, Amount money, ScrollID int, VoucherPosting varchar(50), BranchCode int,
-  CurrencyCode varchar(10), DailyAuto int, SalesAmount money, SalesCurrencyAmount money, ProfitLoss varchar(50),
-  SalCurrencyCode int, ToCurrency varchar(50)
+  Auto int IDENTITY(1,1) NOT NULL, DailyAuto int, TrnDate datetime, BranchCode int, TransactionCode int,
+  TDBatchNumber int, ScrollID int, CrDr smallint, CurrencyCode varchar(10), Amount money, Rate decimal(15,6),
+  BalAmount money, ToCurrency varchar(10), ToRate decimal(15,6), ToAmount money, Remarks varchar(100),
+  RefAuto varchar(255), ProfitLoss money, BaseBalance money, VoucherPosting smallint, NotRate decimal(15,6),
+  ApplCableRateDate datetime, PRIMARY KEY (Auto)
 )
 GO
--- Foreign currency bought (bFriTrans).
+-- Foreign currency bought (dFriTrans): Auto is numbered by the server (the code sets it on Oracle only).
 CREATE TABLE CurrencyPurchase (
-  VoucherPosting varchar(50), CurrencyCode varchar(10), Auto int
+  Auto int IDENTITY(1,1) NOT NULL, DailyAuto int, TrnDate datetime, BranchCode int, TransactionCode int,
+  TDBatchNumber int, ScrollID int, CrDr smallint, CurrencyCode varchar(10), Amount money, Rate decimal(15,6),
+  BalAmount money, IsBoxBalance smallint, ToCurrency varchar(10), ToRate decimal(15,6), ToAmount money,
+  Remarks varchar(100), ProfitLoss money, VoucherPosting smallint, NotRate decimal(15,6), ApplCableRateDate datetime,
+  PRIMARY KEY (Auto)
 )
 GO
 -- Foreign currency sales matched against purchases (dFriTrans).
@@ -362,8 +368,30 @@ CREATE TABLE DayBeginTDBatchNumber (
   TrnDate datetime, TDBatchNumber int
 )
 GO
--- Day book totals saved at the branch day end (dBranchDayEnd).
+-- Day book totals saved at the branch day end, and head office's figures for them (dBranchDayEnd).
 CREATE TABLE DayBookTotals (
-  BranchCode int, TransactionDate datetime, WorkingDate datetime
+  BranchCode int NOT NULL, TransactionDate datetime NOT NULL, OpeningCash money, CreditCash money,
+  CreditClearing money, CreditTransfer money, DebitCash money, DebitClearing money, DebitTransfer money,
+  HOCreditCash money, HOCreditClearing money, HOCreditTransfer money, HODebitCash money, HODebitClearing money,
+  HODebitTransfer money, PRIMARY KEY (BranchCode, TransactionDate)
+)
+GO
+-- Foreign currency purchases still holding a balance, copied each working date (dFriTrans inserts
+-- its values by position: WorkingDate, PurAuto, then CurrencyPurchase's columns; Auto, last, is numbered
+-- by the server, which the code sets on Oracle only).
+CREATE TABLE CurrPurPosition (
+  WorkingDate datetime, PurAuto int, DailyAuto int, TrnDate datetime, BranchCode int, TransactionCode int,
+  TDBatchNumber int, ScrollID int, CrDr smallint, CurrencyCode varchar(10), Amount money, Rate decimal(15,6),
+  BalAmount money, IsBoxBalance smallint, ToCurrency varchar(10), ToRate decimal(15,6), ToAmount money,
+  Remarks varchar(100), Auto int IDENTITY(1,1) NOT NULL, PRIMARY KEY (Auto)
+)
+GO
+-- Clearing items the day begin moves out of ClearingTransactions (dDayBegin inserts SELECT * of it),
+-- so its columns are ClearingTransactions' own.
+SELECT * INTO ClearingTrnHistory FROM ClearingTransactions WHERE 1 = 0
+GO
+-- Old (TBA) account types and the core banking account type and base type they map to (dTBACBSBalance).
+CREATE TABLE cbstbaactype (
+  BranchCode int, TbaCode int, Scheme smallint, BaseType smallint, AcType smallint
 )
 GO

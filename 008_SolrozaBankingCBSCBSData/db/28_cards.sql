@@ -526,3 +526,11 @@ CREATE TABLE CustomerCardLostDetails (
   Authorised smallint, Supervisor int, AuthorisedTime datetime, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
 )
 GO
+-- First activation dates of a customer's (AcNo 0) or an account's (CustNo 0) channels (dCustomerCards);
+-- AutoNo is numbered by the server (the code sets it on Oracle only).
+CREATE TABLE CustAlertActivationDetails (
+  AutoNo bigint IDENTITY(1,1) NOT NULL, CustNo int, AcNo numeric(18,0), LastModifyOpr int, SelfModified smallint,
+  PullSMSActDate datetime, MobileBankWAPActDate datetime, PushSMSActDate datetime, KioskActDate datetime,
+  NetBankingActDate datetime, PRIMARY KEY (AutoNo)
+)
+GO

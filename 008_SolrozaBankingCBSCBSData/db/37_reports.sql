@@ -8,9 +8,9 @@ CREATE TABLE StoredProcParameters (
 )
 GO
 
--- Consumer loan securities (reports).
+-- The goods securing a consumer loan (the consumer goods exception report and DCB statement).
 CREATE TABLE Consumer_Security (
-
+  BranchCode int, Acno numeric(18,0), LimitNumber smallint, ItemNature varchar(100)
 )
 GO
 -- Deposit insurance codes (reports join on accountcodes.agentcode).
@@ -32,5 +32,16 @@ GO
 -- Card transaction types (dCardTrnDetailFile).
 CREATE TABLE CardTrnTypes (
   Code int, Description varchar(100)
+)
+GO
+-- Security depreciation/appreciation entered on a loan account (the security shortage reports).
+CREATE TABLE DeprApprHistory (
+  Acno numeric(18,0), OptionType smallint, TrnDate datetime, OldSecurityAmt money, NewSecAmount money,
+  DepAmount money, OldDepDate datetime, NewDepDueDate datetime, Opr int
+)
+GO
+-- The goods bought with a consumer loan (the loan report).
+CREATE TABLE ConsumerLoanSecurity (
+  Acno numeric(18,0), ItemNature varchar(100), BillNo varchar(30), BillDate datetime, TotalValue money
 )
 GO
