@@ -572,10 +572,10 @@ CREATE TABLE District (
   Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
 )
 GO
--- Errors the program logs (basGen).
+-- Errors the program logs (dBankMaster inserts its values by position, in this order).
 CREATE TABLE ErrorLog (
-  EntryDate datetime, Errortype smallint, BranchCode int, ClassName varchar(100), FunctionName varchar(100),
-  ErrDesc varchar(100), ClientIP varchar(50), UserCode int, AlphaCode varchar(20), EntryTime datetime
+  BranchCode int, Errortype smallint, ClassName varchar(100), FunctionName varchar(100), ErrDesc varchar(2000),
+  ClientIP varchar(50), UserCode int, AlphaCode varchar(20), EntryTime datetime, EntryDate datetime
 )
 GO
 -- GL accounts counted for CRR (dAccounts).

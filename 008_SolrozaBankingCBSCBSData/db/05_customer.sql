@@ -971,10 +971,11 @@ CREATE TABLE CustDirRelation (
   MapDate datetime, Opr smallint, EntryNode int, Status smallint, DelOpr smallint, DelNode int, DelDate datetime, PRIMARY KEY (Auto)
 )
 GO
--- Customer numbers merged into another (dCustomer).
+-- Customer numbers merged into another (dCustomer: MappedCustNo holds the merged numbers' list, AcNoList the
+-- accounts moved; Auto is numbered by the server, which the code sets on Oracle only).
 CREATE TABLE CustNoChangeHistory (
-  CustNo int, AcNoList varchar(50), CorrDate datetime, MappedCustNo int, CorrTime datetime, Opr smallint,
-  Node smallint, Auto int
+  Auto int IDENTITY(1,1) NOT NULL, CustNo int, MappedCustNo varchar(1000), Opr int, Node int, CorrDate datetime,
+  CorrTime datetime, AcNoList varchar(4000), PRIMARY KEY (Auto)
 )
 GO
 -- Customer freezes and their release (dCustomerFreez).

@@ -413,11 +413,11 @@ CREATE TABLE CFATransactions (
 GO
 -- CFA repayments received (dLoanRepaymentsSchedule).
 CREATE TABLE CFArepaytrn (
-  Acno numeric(18,0), SerialNo int, Amount money, ReceiveDate datetime, TrnAuto varchar(50), Status smallint
+  Acno numeric(18,0), SerialNo int, Amount money, ReceiveDate datetime, TrnAuto int, Status smallint
 )
 GO
--- Log of DABACS transfers (dDailytransactions).
+-- Log of DABACS transfers, marked posted by their unique id (dDailytransactions).
 CREATE TABLE dabacsslog (
-  Status smallint, TrnDate datetime, drauto int, BranchCode int, BatchId int, crauto int
+  UniqueID varchar(50), Status smallint, BranchCode int, TrnDate datetime, BatchId int, drauto int, crauto int
 )
 GO

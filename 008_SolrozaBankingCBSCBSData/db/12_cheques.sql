@@ -198,15 +198,17 @@ CREATE TABLE chequebookStockMaster (
   BranchCode int, Pages smallint, OpeningBalance money, Received smallint, Issued smallint
 )
 GO
--- Cheque books withdrawn (dChequeBook).
+-- Cheque books withdrawn (dChequeBook; Auto is numbered by the server, which the code sets on Oracle only).
 CREATE TABLE ChequebookWithdrawLog (
-  Acno numeric(18,0), DeletedDescr varchar(100), Opr smallint, EntryTime datetime, EntryNode int, Auto int
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), DeletedDescr varchar(100), Opr int, EntryTime datetime,
+  EntryNode int, PRIMARY KEY (Auto)
 )
 GO
--- Cheque books reprinted (dChequeBook).
+-- Cheque leaves reprinted (dChequeBook inserts its values by position, in this order; Auto, last, is
+-- numbered by the server, which the code sets on Oracle only).
 CREATE TABLE ChequeBookRePrint (
-  RePrintDateTime datetime, RePrintNode int, BranchCode int, Acno numeric(18,0), ChequeAlpha varchar(10),
-  ChequeNumber int, RePrintOpr int
+  BranchCode int, Acno numeric(18,0), ChequeAlpha varchar(10), ChequeNumber int, Pages smallint,
+  RePrintDateTime datetime, RePrintNode int, RePrintOpr int, Auto int IDENTITY(1,1) NOT NULL, PRIMARY KEY (Auto)
 )
 GO
 -- Cheques captured for CTS/TBA (dChqDetails).

@@ -113,10 +113,10 @@ GO
 
 -- Fixed/floating deposit rate patterns (bDepositRatePatternFixedFloat).
 CREATE TABLE DepositRatePatternFixedFloat (
-  Auto int NOT NULL, Code int, Description varchar(100), Upto1 money, Rate1 decimal(9,4), Upto2 money,
-  Rate2 decimal(9,4), Upto3 money, Rate3 decimal(9,4), Upto4 money, Rate4 decimal(9,4), Upto5 money,
-  Rate5 decimal(9,4), Upto6 money, Rate6 decimal(9,4), Upto7 money, Rate7 decimal(9,4), Upto8 money,
-  Rate8 decimal(9,4), Upto9 money, Rate9 decimal(9,4), Upto10 money, Rate10 decimal(9,4), Month1 smallint,
+  Auto int NOT NULL, Code int, Description varchar(100), Month int, Upto1 int, Rate1 decimal(9,4), Upto2 int,
+  Rate2 decimal(9,4), Upto3 int, Rate3 decimal(9,4), Upto4 int, Rate4 decimal(9,4), Upto5 int,
+  Rate5 decimal(9,4), Upto6 int, Rate6 decimal(9,4), Upto7 int, Rate7 decimal(9,4), Upto8 int,
+  Rate8 decimal(9,4), Upto9 int, Rate9 decimal(9,4), Upto10 int, Rate10 decimal(9,4), Month1 smallint,
   month2 smallint, month3 smallint, month4 smallint, month5 smallint, month6 smallint, month7 smallint,
   month8 smallint, month9 smallint, month10 smallint, Status smallint, PRIMARY KEY (Auto)
 )

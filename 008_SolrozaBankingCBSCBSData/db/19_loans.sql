@@ -289,6 +289,7 @@ CREATE TABLE CallerWorkDetail (
   Callid int NOT NULL, BatchId int, PhoneNo varchar(30), CallTo varchar(50), CallDate datetime, Acno numeric(18,0),
   Calltime datetime, IsPromise smallint, NotContacted smallint, Promise1 varchar(50), Date1 datetime,
   PromiseAmt1 money, Promise2 varchar(50), Date2 datetime, PromiseAmt2 money, Promise3 varchar(50), Date3 datetime,
-  PromiseAmt3 money, NextContactDate datetime, Remarks varchar(255), Status smallint, PRIMARY KEY (Callid)
+  PromiseAmt3 money, NextContactDate datetime, Remarks varchar(255), Status smallint, Opr smallint, EntryNode int,
+  PRIMARY KEY (Callid)
 )
 GO

@@ -227,12 +227,11 @@ CREATE TABLE Commission (
   Percentage money, Round smallint, Maximum money, PRIMARY KEY (Auto)
 )
 GO
--- Commitment charges on unused limits (bChargeCalc).
+-- Commitment charges worked out on limits (dChargeCalc inserts its values by position, in this order;
+-- Status 1 for a projection, 2 otherwise).
 CREATE TABLE CommitmentChg (
-  Status smallint, Acno numeric(18,0), NextReviewDate datetime, BaseType smallint, LimitNumber smallint,
-  OtherChgPattern varchar(50), ChargesType varchar(10), AcType smallint, ReviewDate datetime, TrnDate datetime,
-  BranchCode int, Limit money, MinAmtOfInt money, IntRate numeric(10,4), Actualint varchar(50),
-  ReceivedInt varchar(50)
+  BranchCode int, Acno numeric(18,0), TrnDate datetime, Limit money, dp money, MinAmtOfInt money,
+  IntRate decimal(9,4), Actualint money, ReceivedInt money, Status smallint
 )
 GO
 -- Direct charges and their PL heads (dTrnDirectChargesMst).
