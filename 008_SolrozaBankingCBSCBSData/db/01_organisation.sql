@@ -551,9 +551,10 @@ CREATE TABLE Country (
   Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), ShortCode varchar(10), PRIMARY KEY (Code, LangId)
 )
 GO
--- Controlling branches of each branch and their accounts (dControllingBranchMaster).
+-- Controlling branches of each branch and their accounts (dControllingBranchMaster); Srno is numbered by the
+-- server (the code sets it on Oracle only).
 CREATE TABLE ControllingBranchMaster (
-  Srno int NOT NULL, BranchCode int, BranchName varchar(100), Acno numeric(18,0), IsAcAvailable int,
+  Srno int IDENTITY(1,1) NOT NULL, BranchCode int, BranchName varchar(100), Acno numeric(18,0), IsAcAvailable int,
   ControllingBranchCode int, Status smallint, Opr smallint, EntryNode int, ControllingGroup smallint, PRIMARY KEY (Srno)
 )
 GO

@@ -122,9 +122,9 @@ CREATE TABLE TrnCurrencyConversion (
 )
 GO
 
--- Cash deposit scrolls (dCashDepoScrollMst).
+-- Cash deposit scrolls (dCashDepoScrollMst); Auto is numbered by the server (the code sets it on Oracle only).
 CREATE TABLE CashDepoScrollMst (
-  Auto int NOT NULL, ScrollNo int, BranchCode int, TrnDate datetime, DailyAuto int, CashierAuto int,
+  Auto int IDENTITY(1,1) NOT NULL, ScrollNo int, BranchCode int, TrnDate datetime, DailyAuto int, CashierAuto int,
   Acno numeric(18,0), CurrencyCode varchar(10), Amount money, EntryOpr int, EntryNode int, EntryTime datetime,
   Status smallint, Indicator smallint, Commission money, Exchange money, Particulars varchar(200),
   statementrequest smallint, ATMCardRequest smallint, GeneralEnquriyMessage varchar(200), PRIMARY KEY (Auto)

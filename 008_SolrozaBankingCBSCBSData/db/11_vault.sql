@@ -146,9 +146,10 @@ CREATE TABLE CashInTransitAlert (
   CashierTranScrollId int, DailyAuto int, WorkingDate datetime, PRIMARY KEY (Auto)
 )
 GO
--- Cash-in-transit limits per currency (bCashInTransitParameter).
+-- Cash-in-transit limits per currency (bCashInTransitParameter); Auto is numbered by the server (the code sets it
+-- on Oracle only).
 CREATE TABLE CashInTransitParameter (
-  Auto int NOT NULL, TransactionLimit money, InsuranceLimit money, CurrencyCode varchar(10), PRIMARY KEY (Auto)
+  Auto int IDENTITY(1,1) NOT NULL, TransactionLimit money, InsuranceLimit money, CurrencyCode varchar(10), PRIMARY KEY (Auto)
 )
 GO
 -- A currency chest's day balance by denomination, notes and coins (bCurrencyChestBalance).

@@ -151,9 +151,10 @@ CREATE TABLE ProductIntegration (
 )
 GO
 
--- Cheque books a branch sends back to head office (dChqBookTrfToHO).
+-- Cheque books a branch sends back to head office (dChqBookTrfToHO); Auto is numbered by the server (the code sets
+-- it on Oracle only).
 CREATE TABLE ChqBookTrfToHO (
-  Auto int NOT NULL, BatchId int, Pages smallint, Series varchar(6), StartPageNo int, BranchCode int,
+  Auto int IDENTITY(1,1) NOT NULL, BatchId int, Pages smallint, Series varchar(6), StartPageNo int, BranchCode int,
   TrfDate datetime, Opr smallint, EntryNode int, Spr smallint, AuthoNode int, Authorised smallint, Status smallint,
   RecBy int, RecAuthorised smallint, PRIMARY KEY (Auto)
 )
@@ -164,9 +165,9 @@ CREATE TABLE ChequeBookNotAllowAcMst (
   EntryNode int, AuthoDate datetime, AuthoNode int, Status smallint, Authorised smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
 )
 GO
--- Cheque book requests (dChequeBookRequest).
+-- Cheque book requests (dChequeBookRequest); Auto is numbered by the server (the code sets it on Oracle only).
 CREATE TABLE ChequeBookRequest (
-  Auto int NOT NULL, BranchCode int, Acno numeric(18,0), Pages smallint, NoofBooks smallint,
+  Auto int IDENTITY(1,1) NOT NULL, BranchCode int, Acno numeric(18,0), Pages smallint, NoofBooks smallint,
   Particulars varchar(200), Opr smallint, Spr smallint, Status smallint, Authorised smallint, EntryDate datetime,
   AsciiGenerated smallint, AsciiGeneratedDate datetime, AsciiGeneratedOpr smallint, BearerOrder smallint,
   StartingChqNumber int, EndingChqNumber int, PatternNo varchar(20), SubPatternNo varchar(20), Charges money, PRIMARY KEY (Auto)
@@ -185,9 +186,9 @@ CREATE TABLE ChequeBookIndentPara (
   IndentSize int, PRIMARY KEY (BranchGrade, Pages, ChequeType, StationaryType, SchemeAlpha, Series)
 )
 GO
--- Cheque book indents (dChequeBookIndentTrn).
+-- Cheque book indents (dChequeBookIndentTrn); Auto is numbered by the server (no code numbers it).
 CREATE TABLE ChequeBookIndentTrn (
-  Auto int NOT NULL, BranchCode int, Pages smallint, ChequeType smallint, MinStock int, ExistingStock int,
+  Auto int IDENTITY(1,1) NOT NULL, BranchCode int, Pages smallint, ChequeType smallint, MinStock int, ExistingStock int,
   IndentedStock int, IndentDate datetime, EntryTime datetime, FlagReceived smallint, ReceiveDate datetime,
   ReceiveTime datetime, StationaryType smallint, SchemeAlpha varchar(10), Series varchar(6), IsManualEntry smallint,
   EntryOpr int, EntryReason varchar(100), IsLive smallint, Available int, IndentSize int, PRIMARY KEY (Auto)

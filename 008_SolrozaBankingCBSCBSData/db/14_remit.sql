@@ -506,9 +506,10 @@ CREATE TABLE ExternalFileHdr (
   Status smallint, ContraAcno numeric(18,0), TDBatchNumber int, PRIMARY KEY (Auto)
 )
 GO
--- ECS entries refused when a file was taken in (bECSRBIINVALIDTRANS).
+-- ECS entries refused when a file was taken in (bECSRBIINVALIDTRANS); Auto is numbered by the
+-- server (the code leaves it empty on a new row).
 CREATE TABLE ECSRBIINVALIDTRANS (
-  Auto int NOT NULL, ECSFileAuto int, ECSTransDate datetime, ECSTransCode smallint, ECSTransAmount money,
+  Auto int IDENTITY(1,1) NOT NULL, ECSFileAuto int, ECSTransDate datetime, ECSTransCode smallint, ECSTransAmount money,
   LedgerNo int, DestAcHolder varchar(50), DestAcType int, DestAcno numeric(18,0), DestSortCode int,
   UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50), ItemSeqNo varchar(20),
   CheckSum varchar(50), UserShortName varchar(100), Status smallint, Authorised smallint, Operator int,
@@ -542,9 +543,10 @@ CREATE TABLE ECSReturnReason (
   Code int NOT NULL, Descr varchar(100), PRIMARY KEY (Code)
 )
 GO
--- ECS files taken in from the clearing house (bECSRBIFileHdr).
+-- ECS files taken in from the clearing house (bECSRBIFileHdr); Auto is numbered by the server
+-- (the code leaves it empty on a new row).
 CREATE TABLE ECSRBIFileHDR (
-  Auto int NOT NULL, ClgBranchCode int, FileName varchar(200), ECSTransDate datetime, FileImportDate datetime,
+  Auto int IDENTITY(1,1) NOT NULL, ClgBranchCode int, FileName varchar(200), ECSTransDate datetime, FileImportDate datetime,
   TotalRecords int, TotalAmount money, IsFileMerged smallint, Status smallint, Authorised smallint, Operator int,
   Supervisor int, BranchCode int, PRIMARY KEY (Auto)
 )

@@ -517,9 +517,9 @@ CREATE TABLE CustNetBankLimits (
   MobMonthlyAmountLimit money, MobYearlyAmountLimit money, PRIMARY KEY (BaseType, Description, CurrencyCode)
 )
 GO
--- Cards reported lost (dCustomerCardLostDetails).
+-- Cards reported lost (dCustomerCardLostDetails); Auto is numbered by the server (the code sets it on Oracle only).
 CREATE TABLE CustomerCardLostDetails (
-  Auto int NOT NULL, TrnDate datetime, CustNo int, BranchCode int, Acno numeric(18,0), CardNo numeric(20,0),
+  Auto int IDENTITY(1,1) NOT NULL, TrnDate datetime, CustNo int, BranchCode int, Acno numeric(18,0), CardNo numeric(20,0),
   PrimaryAddOn smallint, BasicCardNo numeric(20,0), VIPFlag smallint, OwnerCode smallint, StartDate datetime,
   ExpiryDate datetime, EmbossedName varchar(100), CardType smallint, ProductCode smallint, DeliveryDate datetime,
   LostDate datetime, LostReasion smallint, Particulars varchar(200), Operator int, EntryTime datetime, EntryNode int,
