@@ -35,7 +35,7 @@ CREATE TABLE CreditRatePattern (
   Amount1 money, Rate1 decimal(9,4), Amount2 money, Rate2 decimal(9,4), Amount3 money, Rate3 decimal(9,4),
   Amount4 money, Rate4 decimal(9,4), Amount5 money, Rate5 decimal(9,4), Amount6 money, Rate6 decimal(9,4),
   Amount7 money, Rate7 decimal(9,4), Amount8 money, Rate8 decimal(9,4), Amount9 money, Rate9 decimal(9,4),
-  Amount10 money, Rate10 decimal(9,4), Saving varchar(50), Currentt varchar(50), Staff smallint,
+  Amount10 money, Rate10 decimal(9,4), Saving smallint, Currentt smallint, Staff smallint,
   SeniorCitizen smallint, IslamicBanking smallint, PRIMARY KEY (Code, StartingDate)
 )
 GO

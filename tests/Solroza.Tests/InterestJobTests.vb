@@ -67,6 +67,31 @@ Public Class InterestJobTests
         Next
     End Sub
 
+    ' A savings credit rate pattern (bCreditRatePattern) entered from 1-Apr-2025 at 3.5%, then its rate
+    ' changed to 4% from 1-Oct-2025: the running period is closed the day before and a new one opened
+    ' (the class opens each period up to its fixed end, 31-Dec-2025, so the dates lie before it).
+    <Fact>
+    Public Sub ACreditRatePatternsRateIsChangedFromADate()
+        Client.Run(AddressOf RatePatternScenario)
+    End Sub
+
+    Private Shared Sub RatePatternScenario()
+        Dim code As Short = CShort(Rows("select isnull(max(code),0) + 1 from CreditRatePattern").Rows(0)(0))
+        Dim p As New bCreditRatePattern With {.Code = code, .Description = "J18 SB PATTERN", .StartingDate = #4/1/2025#,
+            .Amount1 = 99999999D, .Rate1 = 3.5D, .Saving = 1, .lngUserID = 1}
+        Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim change As New bCreditRatePattern With {.Code = code, .Description = "J18 SB PATTERN", .Amount1 = 99999999D, .Rate1 = 4D,
+            .Saving = 1, .lngUserID = 1}
+        Assert.True(change.UpdateDateAndRateChange(code, #10/1/2025#))
+        Assert.True(p.GetRecord(code, #4/1/2025#))
+        Assert.Equal(#9/30/2025#, CDate(p.EndingDate))
+        Assert.Equal(3.5D, p.Rate1)
+        Assert.True(p.GetRecord(code, #10/1/2025#))
+        Assert.Equal(4D, p.Rate1)
+        Assert.Equal(1, p.Saving)
+    End Sub
+
     ' The savings type's interest-paid head, set once.
     Private Shared Sub InterestPaidHead()
         OpenHead(PaidHead, "J18 INTEREST PAID", LoanJobTests.Br)
