@@ -891,9 +891,9 @@ GO
 
 -- Documents a customer or security may be asked for (bDocumentMaster).
 CREATE TABLE DocumentMaster (
-  Auto int NOT NULL, Description varchar(100), Date1 datetime, Date2 datetime, Number1 varchar(50),
-  Number2 varchar(50), Quantity1 int, Quantity2 int, UnitofMeasure1 varchar(50), UnitofMeasure2 varchar(50),
-  Amount1 money, Amount2 money, Operator int, Supervisor int, Authorised smallint, Status smallint,
+  Auto int NOT NULL, Description varchar(100), Date1 varchar(50), Date2 varchar(50), Number1 varchar(50),
+  Number2 varchar(50), Quantity1 varchar(50), Quantity2 varchar(50), UnitofMeasure1 varchar(50), UnitofMeasure2 varchar(50),
+  Amount1 varchar(50), Amount2 varchar(50), Operator int, Supervisor int, Authorised smallint, Status smallint,
   CustBankDocument smallint, PRIMARY KEY (Auto)
 )
 GO
@@ -958,9 +958,9 @@ GO
 CREATE TABLE CIBILGapDataEntry (
   AutoNo int NOT NULL, BranchCode int, CustId int, Acno numeric(18,0), PurposeOfFinancing smallint,
   ContractNegativeStatus smallint, BirthSurname varchar(100), FateStatus smallint, BusinessName varchar(100),
-  MonthlyExpense money, IndividualNegativeStatus smallint, NewTazkiraNumber int, PassportIssuerCountry int,
-  ForeignUniqueId int, LabourCard varchar(50), IndividualResPostalCode int, TradeName varchar(100),
-  LegalForm smallint, BusinessStatus smallint, NoOfEmployees smallint, CompanyAddressPostalCode int,
+  MonthlyExpense money, IndividualNegativeStatus smallint, NewTazkiraNumber varchar(30), PassportIssuerCountry int,
+  ForeignUniqueId varchar(30), LabourCard varchar(50), IndividualResPostalCode varchar(20), TradeName varchar(100),
+  LegalForm smallint, BusinessStatus smallint, NoOfEmployees smallint, CompanyAddressPostalCode varchar(20),
   AdditionalInformation varchar(50), Status smallint, Authorised smallint, OperatorId int, SupervisorId int,
   EntryDate datetime, AuthorisedDate datetime, PRIMARY KEY (AutoNo)
 )
@@ -1011,7 +1011,7 @@ CREATE TABLE CustomerRemarks (
 GO
 -- A customer's accounts at other banks (dCustOtherBankDetails).
 CREATE TABLE CustOtherBankDetails (
-  CustNo int NOT NULL, Srno int NOT NULL, AcName varchar(100), AcType smallint, BankName varchar(100),
+  CustNo int NOT NULL, Srno int NOT NULL, AcName varchar(100), AcType varchar(30), BankName varchar(100),
   BankAddress varchar(100), Status smallint, AcNumber varchar(30), PRIMARY KEY (CustNo, Srno)
 )
 GO

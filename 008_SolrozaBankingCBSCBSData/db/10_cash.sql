@@ -133,7 +133,7 @@ GO
 -- Cash withdrawal requests (DCashWithdrawalRequest).
 CREATE TABLE CashWithdrawalRequest (
   Auto int NOT NULL, BranchCode int, TrnDate datetime, Acno numeric(18,0), CustNo int, Amount money,
-  ForDate datetime, Status smallint, SRMSRefNo int, Opr smallint, DailyAuto int, TDBatchNumber int, EntryNode int,
+  ForDate datetime, Status smallint, SRMSRefNo varchar(30), Opr smallint, DailyAuto int, TDBatchNumber int, EntryNode int,
   Dailytrndate datetime, PRIMARY KEY (Auto)
 )
 GO

@@ -216,10 +216,10 @@ GO
 CREATE TABLE ChqDetails (
   Auto int NOT NULL, TrnDate datetime, BranchCode int, LocalOutstation smallint, OwnOther smallint,
   Acno numeric(18,0), AcNoAlpha varchar(50), Name varchar(100), ChqNo int, ChqDate datetime, Amount money,
-  BCBCode int, BankCode smallint, CityCode smallint, BrCode smallint, DrawerName varchar(100),
+  BCBCode varchar(20), BankCode smallint, CityCode smallint, BrCode smallint, DrawerName varchar(100),
   Particulars varchar(200), ClearingType smallint, ChargesPattern smallint, Charges money, FrontScanOver smallint,
   FrontImgSize int, FrontImgDate datetime, BackScanOver smallint, BackImgSize int, BackImgDate datetime,
-  UniqueNo int, Authorised smallint, Opr smallint, Spr smallint, Status smallint, Exported smallint,
+  UniqueNo varchar(30), Authorised smallint, Opr smallint, Spr smallint, Status smallint, Exported smallint,
   ExportMedia smallint, ExportDate datetime, ExportBy varchar(50), BookedInTBA smallint, BookingDate datetime,
   BookingVchrNo int, PostedInTBA smallint, PostingDate datetime, CreditedInTBA smallint, CreditDate datetime,
   Returned smallint, ReturnDate datetime, ReturnReason smallint, RetChrgPattern smallint, RetCharges money,

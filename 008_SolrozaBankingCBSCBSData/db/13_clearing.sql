@@ -323,14 +323,14 @@ CREATE TABLE ChequesRecdClgHouse (
 GO
 -- Cheque images and details for CTS clearing (dCTSDetails).
 CREATE TABLE CTSDetails (
-  Auto int NOT NULL, BCBCode int, BankCode smallint, CityCode smallint, BrCode smallint, FrontImgSize int,
+  Auto int NOT NULL, BCBCode varchar(20), BankCode smallint, CityCode smallint, BrCode smallint, FrontImgSize int,
   FrontImgDate datetime, FrontImgFileName varchar(100), FrontImageType smallint, BackImgSize int,
   BackImgDate datetime, BackImgFileName varchar(100), BackImageType smallint, Varified smallint,
   ImportedBy varchar(50), Exported smallint, ExportDate datetime, ExportBy varchar(50), Status smallint,
-  PayeeAcNo numeric(18,0), Archived smallint, ArchivedOn varchar(50), ArchiveLabel varchar(50), CurrencyAmount money,
+  PayeeAcNo varchar(30), Archived smallint, ArchivedOn varchar(50), ArchiveLabel varchar(50), CurrencyAmount money,
   CurrencyRate decimal(15,6), CurrencyCode varchar(10), FrontSideComputedHash varchar(50),
-  BackSideComputedHash varchar(50), DrCurrencyAmount money, DrCurrencyCode int, CrCurrencyAmount money,
-  crCurrencycode int, slipBookingAuto varchar(50), SlipBookingBatchAuto int, PRIMARY KEY (Auto)
+  BackSideComputedHash varchar(50), DrCurrencyAmount money, DrCurrencyCode varchar(10), CrCurrencyAmount money,
+  crCurrencycode varchar(10), slipBookingAuto varchar(50), SlipBookingBatchAuto int, PRIMARY KEY (Auto)
 )
 GO
 -- CTS file numbers handed out (customerData).
@@ -355,7 +355,7 @@ CREATE TABLE CTSTransactions (
 GO
 -- Cheques returned by the clearing house (dChqReturnFromRBI).
 CREATE TABLE ChqReturnFromRBI (
-  Auto int NOT NULL, ReturnDate datetime, BranchCode int, BCBCode int, ChqNo int, ChqDate datetime, Amount money,
+  Auto int NOT NULL, ReturnDate datetime, BranchCode int, BCBCode varchar(20), ChqNo int, ChqDate datetime, Amount money,
   Returned smallint, RetReasonCode smallint, RetReason varchar(100), Opr smallint, Spr smallint, Status smallint, PRIMARY KEY (Auto)
 )
 GO

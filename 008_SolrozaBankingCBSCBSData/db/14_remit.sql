@@ -478,7 +478,7 @@ CREATE TABLE ConstituentBank (
   Phone2 varchar(50), Fax varchar(20), Telex varchar(50), Telegraph varchar(50), Email varchar(100),
   AlphaCode varchar(20), CityCode smallint, RBIClgCode int, RBICode int, DDIssueBankLimit money,
   ChargesPatternNo int, GLAcNo numeric(18,0), DDPrint smallint, PrtName varchar(100), AdviceAlpha varchar(6),
-  Status tinyint, Authorised tinyint, AdviceNo int, LastAdviceDate datetime, MinBal money,
+  Status tinyint, Authorised tinyint, AdviceNo varchar(20), LastAdviceDate datetime, MinBal money,
   LimitOnSingleDDIssue money, LimitOnSingleDDPay money, OutwardBillsYN smallint, InwardBillsYN smallint,
   TTIssueYN smallint, TTPayYN smallint, LimitOnSingleTTIssue money, LimitOnSingleTTPay money, TTChargesPattern int,
   CommRecPLAc numeric(18,0), CommPayPLAc numeric(18,0), ExchangeRecPLAc numeric(18,0), ExchangePayPLAc numeric(18,0),
@@ -494,7 +494,7 @@ CREATE TABLE ConstituentBranch (
   Address2 varchar(100), Address3 varchar(100), City varchar(50), State varchar(50), Pin varchar(10),
   Phone1 varchar(50), Phone2 varchar(50), Fax varchar(20), Telex varchar(50), Telegraph varchar(50),
   Email varchar(100), AlphaCode varchar(20), CityCode int, RBIClgCode int, RBICode int, InstrumentAlpha varchar(6),
-  InstrumentNo varchar(50), AdviceAlpha varchar(6), AdviceNo int, CommencementDate datetime, Status smallint,
+  InstrumentNo varchar(50), AdviceAlpha varchar(6), AdviceNo varchar(20), CommencementDate datetime, Status smallint,
   Supervisor int, Authorised smallint, AuthorisationDate datetime, Operator int, IsMas tinyint, KeyNo int,
   MasCode int, PRIMARY KEY (CBCode, CBrCode)
 )
@@ -510,7 +510,7 @@ GO
 -- server (the code leaves it empty on a new row).
 CREATE TABLE ECSRBIINVALIDTRANS (
   Auto int IDENTITY(1,1) NOT NULL, ECSFileAuto int, ECSTransDate datetime, ECSTransCode smallint, ECSTransAmount money,
-  LedgerNo int, DestAcHolder varchar(50), DestAcType int, DestAcno numeric(18,0), DestSortCode int,
+  LedgerNo varchar(20), DestAcHolder varchar(50), DestAcType int, DestAcno varchar(30), DestSortCode varchar(20),
   UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50), ItemSeqNo varchar(20),
   CheckSum varchar(50), UserShortName varchar(100), Status smallint, Authorised smallint, Operator int,
   Supervisor int, Reason varchar(100), BranchCode int, Indicator smallint, PRIMARY KEY (Auto)
@@ -519,7 +519,7 @@ GO
 -- The entries of an external file (dExternalFileDtl).
 CREATE TABLE ExternalFileDtl (
   ExtFileHdrAuto int NOT NULL, Srno int NOT NULL, BranchCode int, Acno numeric(18,0), ValueDate datetime,
-  Amount money, RefNo varchar(30), PartyName varchar(100), Particulars varchar(200), LocationID int,
+  Amount money, RefNo varchar(30), PartyName varchar(100), Particulars varchar(200), LocationID varchar(20),
   CurrencyCode varchar(10), ImportDate datetime, Authorised smallint, Status smallint, Operator int, Supervisor int,
   ParticularLoc varchar(100), TDBatchNumber int, PRIMARY KEY (ExtFileHdrAuto, Srno)
 )
@@ -533,8 +533,8 @@ GO
 -- ECS mandates of a client (dECSClientMaster).
 CREATE TABLE ECSClientMaster (
   Auto int NOT NULL, BranchCode int, Acno numeric(18,0), UserNumber numeric(18,0), ECSTransAmount money,
-  ECSFirstTrnDate datetime, ECSTotalInst int, LedgerNo int, UserName varchar(100), UserDebit varchar(50),
-  DestAcType int, DestAcno numeric(18,0), DestSortCode int, DestAcHolder varchar(50), Status smallint,
+  ECSFirstTrnDate datetime, ECSTotalInst int, LedgerNo varchar(20), UserName varchar(100), UserDebit varchar(50),
+  DestAcType int, DestAcno varchar(30), DestSortCode varchar(20), DestAcHolder varchar(50), Status smallint,
   Authorised smallint, Operator int, Supervisor int, PRIMARY KEY (Auto)
 )
 GO
@@ -553,7 +553,7 @@ CREATE TABLE ECSRBIFileHDR (
 GO
 -- Draft stock per branch (dDDStock).
 CREATE TABLE DDStock (
-  BranchCode int NOT NULL, Startingnumber int NOT NULL, Bank smallint, StartingAlphaCode int, EndingAlphaCode int,
+  BranchCode int NOT NULL, Startingnumber int NOT NULL, Bank smallint, StartingAlphaCode varchar(6), EndingAlphaCode varchar(6),
   EndingNumber int, Year smallint, PRIMARY KEY (BranchCode, Startingnumber)
 )
 GO

@@ -222,7 +222,7 @@ GO
 
 -- Commission and charge slabs of a charge pattern (bCommission).
 CREATE TABLE Commission (
-  Auto int NOT NULL, ChargesID smallint, ChgType smallint, PaternCode smallint, PaternName varchar(100),
+  Auto int NOT NULL, ChargesID smallint, ChgType varchar(10), PaternCode smallint, PaternName varchar(100),
   Slab smallint, FromRS money, ToRS money, Flat money, Base money, Minimum money, PartOf money, Charge money,
   Percentage money, Round smallint, Maximum money, PRIMARY KEY (Auto)
 )
@@ -236,7 +236,7 @@ CREATE TABLE CommitmentChg (
 GO
 -- Direct charges and their PL heads (dTrnDirectChargesMst).
 CREATE TABLE DirectChargesMst (
-  Auto int NOT NULL, ChargesNo smallint, Charges money, PLAcNo numeric(18,0), Opr smallint, EntryTime datetime,
+  Auto int NOT NULL, ChargesNo smallint, Charges varchar(100), PLAcNo numeric(18,0), Opr smallint, EntryTime datetime,
   Status smallint, PRIMARY KEY (Auto)
 )
 GO

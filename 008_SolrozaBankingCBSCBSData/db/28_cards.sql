@@ -467,10 +467,10 @@ GO
 
 -- Card transactions read from a card switch file (dCardTrnDetailFile).
 CREATE TABLE CardTrnDetailFile (
-  AutoNo int NOT NULL, HeaderAutoNo int, ClientBranch int, CounterBankAccount int, InstitutionNumber bigint,
+  AutoNo int NOT NULL, HeaderAutoNo int, ClientBranch varchar(20), CounterBankAccount int, InstitutionNumber bigint,
   AccountNumber numeric(20,0), RecordDate datetime, TransactionSlip int, AuthorizationNo int,
   CardNumber numeric(20,0), TransactionDate datetime, DB_Cr_Indicator int, MerchantName varchar(100),
-  MerchantCity varchar(50), MerchantCountry int, TransactionType int, TransactionClass int, TransactionCategory int,
+  MerchantCity varchar(50), MerchantCountry varchar(20), TransactionType int, TransactionClass int, TransactionCategory int,
   TransactionSource int, TRansactionAmount money, TransactionCurrency int, AccountingAmount money,
   AccountCurrency int, ScrollID int, TDBatchNumber int, TrnDate datetime, Status smallint, Supervisor int,
   AuthoNode int, AuthorisedTime datetime, Remarks varchar(255), IsProcessed smallint, ProcessDate datetime,
@@ -498,7 +498,7 @@ GO
 -- A customer's cards (dCustomerCardMaster).
 CREATE TABLE CustomerCardMaster (
   CustNo int NOT NULL, Code smallint NOT NULL, BranchCode int, CardNature smallint, CardType smallint,
-  BankType smallint, CardNumber numeric(20,0), CardIssueDate datetime, CardExpiryDate datetime, CreditLimit money,
+  BankType smallint, CardNumber varchar(20), CardIssueDate datetime, CardExpiryDate datetime, CreditLimit money,
   CashLimit money, Operator int, Supervisor int, Authorised smallint, Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (CustNo, Code)
 )
 GO

@@ -143,7 +143,7 @@ GO
 CREATE TABLE CapitalNoteBidRec (
   Auto int NOT NULL, CapNoteAuto int, BidderAcno numeric(18,0), Amount1 money, Rate1 decimal(9,4), Amount2 money,
   Rate2 decimal(9,4), RecDate datetime, FinalAmount1 money, Finalrate1 decimal(9,4), FinalAmount2 money,
-  FinalRate2 decimal(9,4), FormNo int, Remarks varchar(255), Status smallint, Operator int, Supervisor int,
+  FinalRate2 decimal(9,4), FormNo varchar(20), Remarks varchar(255), Status smallint, Operator int, Supervisor int,
   BidEntryDate datetime, Name varchar(100), DepositAcno1 numeric(18,0), Depositacno2 numeric(18,0),
   DepositNo1 smallint, DepositNo2 smallint, PRIMARY KEY (Auto)
 )
@@ -160,8 +160,8 @@ CREATE TABLE DPClientMaster (
   JointCust2 int, JointBirthDate1 datetime, JointBirthDate2 datetime, IsNominee tinyint, NomName varchar(100),
   NomBirthDate datetime, NomRelation smallint, NAdd1 varchar(50), NAdd2 varchar(50), NAdd3 varchar(50),
   NCity varchar(50), NPin varchar(50), POAGiven tinyint, Password varchar(50), BankAcType smallint,
-  BankAcNo numeric(20,0), BankName varchar(100), BAdd1 varchar(50), BAdd2 varchar(50), BAdd3 varchar(50),
-  BCity varchar(50), BPin varchar(50), MICRCode int, RBIRefNo int, RBIApprovalDate datetime, SEBIRegNo int,
+  BankAcNo varchar(30), BankName varchar(100), BAdd1 varchar(50), BAdd2 varchar(50), BAdd3 varchar(50),
+  BCity varchar(50), BPin varchar(50), MICRCode varchar(20), RBIRefNo varchar(30), RBIApprovalDate datetime, SEBIRegNo varchar(30),
   Document1 int, Document2 int, Document3 int, Status smallint, Authorised smallint, EntryOpr smallint,
   EntrySpr smallint, EntryNode smallint, EntryDate datetime, EntryAuthoNode smallint, EntryAuthoDate datetime,
   CorrOpr smallint, CorrSpr smallint, CorrNode smallint, CorrDate datetime, CorrAuthoNode smallint,
@@ -180,7 +180,7 @@ GO
 -- Shares bought and sold under PIS for a customer (dCustPISTransaction).
 CREATE TABLE CustPISTransaction (
   Auto int NOT NULL, DailyAuto int, TrnDate datetime, BranchCode int, SelPurc smallint, ScriptCode varchar(20),
-  CustomerCode int, LECNo int, LECDate datetime, RefrenceNo int, Remarks varchar(255), Qty int, Rate money,
+  CustomerCode int, LECNo varchar(30), LECDate datetime, RefrenceNo varchar(30), Remarks varchar(255), Qty int, Rate money,
   TransactionCode smallint, Opr smallint, EntryTime datetime, Node smallint, Spr smallint, AuthoTime datetime,
   AuthoNode smallint, Authorised smallint, Status smallint, Amount money, Balance money, PISAuto int,
   PurchaseDate datetime, SellingDate datetime, HoldDays int, PurchaseRate money, SellingRate money, ProfitLoss money, PRIMARY KEY (Auto)
@@ -188,16 +188,16 @@ CREATE TABLE CustPISTransaction (
 GO
 -- Commemorative coin stock per branch and teller (dCommemoStockDtl).
 CREATE TABLE CommemoStockDtl (
-  Auto int NOT NULL, CommemoCode int, BranchCode int, Received int, Issue int, Balance int, TellerCode int, Lost int, PRIMARY KEY (Auto)
+  Auto int NOT NULL, CommemoCode varchar(20), BranchCode int, Received int, Issue int, Balance int, TellerCode int, Lost int, PRIMARY KEY (Auto)
 )
 GO
 -- A customer's PIS (portfolio investment) details (bCustomerPISDetails).
 CREATE TABLE CustomerPISDetails (
-  CustNo int NOT NULL, BranchCode int, NriOcbCode int, InvestorType smallint, Broker smallint,
+  CustNo int NOT NULL, BranchCode int, NriOcbCode varchar(20), InvestorType smallint, Broker smallint,
   PlaceIncorporation varchar(50), DateIncorporation datetime, PaidupCapital money, PaidupCurrency varchar(50),
-  BankRefNo int, Remarks varchar(255), Status smallint, Authorised smallint, Operator int, Supervisor int,
+  BankRefNo varchar(30), Remarks varchar(255), Status smallint, Authorised smallint, Operator int, Supervisor int,
   EntryNode int, EntryTime datetime, AuthoNode int, AuthoDateTime datetime, DPType smallint, DPid varchar(20),
-  ClientId numeric(18,0), Acno numeric(18,0), PRIMARY KEY (CustNo)
+  ClientId varchar(20), Acno numeric(18,0), PRIMARY KEY (CustNo)
 )
 GO
 -- DP client holdings per script (dClientStockMaster).
@@ -205,7 +205,7 @@ CREATE TABLE ClientStockMaster (
   Auto int NOT NULL, TerminalType int, BranchCode int, DPid varchar(20), ClientId numeric(18,0), Exchange int,
   ScriptCode varchar(20), ISINNo varchar(20), NoofShares int, Status smallint, EntryOpr int, EntrySpr int,
   EntryDate datetime, Authorised smallint, EntryNode int, LockedIn smallint, LockedPeriod smallint,
-  LockedFromDate datetime, LockReleaseDate datetime, InvestmentDate datetime, StockType int, FolioNo int,
+  LockedFromDate datetime, LockReleaseDate datetime, InvestmentDate datetime, StockType int, FolioNo varchar(30),
   CorrOpr int, CorrSpr int, CorrAuthorised smallint, CorrNode int, Rate numeric(18,2), PRIMARY KEY (Auto)
 )
 GO
@@ -216,7 +216,7 @@ CREATE TABLE ClientSubType (
 GO
 -- Commemorative coins despatched to a branch (dCommBranchInWard).
 CREATE TABLE CommBranchInWard (
-  Auto int NOT NULL, CommemoCode int, BranchCode int, NoOfUnits int, DespatchBy varchar(50), DespatchDate datetime,
+  Auto int NOT NULL, CommemoCode varchar(20), BranchCode int, NoOfUnits int, DespatchBy int, DespatchDate datetime,
   EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
   Status smallint, TellerCode int, Indicator smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
 )
@@ -249,21 +249,21 @@ CREATE TABLE CapitalBidderMst (
 GO
 -- Commemorative coins lost (dCommemoStockLost).
 CREATE TABLE CommemoStockLost (
-  Auto int NOT NULL, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
+  Auto int NOT NULL, CommemoCode varchar(20), BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
   EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
   Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
 )
 GO
 -- Commemorative coins received (bcommemoStockReceived).
 CREATE TABLE commemoStockReceived (
-  Auto int NOT NULL, CommemoCode int, BranchCode int, ReceivedDate datetime, NoOfUnits int, Opr smallint,
+  Auto int NOT NULL, CommemoCode varchar(20), BranchCode int, ReceivedDate datetime, NoOfUnits int, Opr smallint,
   EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
   Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
 )
 GO
 -- Commemorative coins returned (dCommemoStockReturn).
 CREATE TABLE CommemoStockReturn (
-  Auto int NOT NULL, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
+  Auto int NOT NULL, CommemoCode varchar(20), BranchCode int, TrnDate datetime, NoOfUnits int, Amount money, Opr smallint,
   EntryTime datetime, EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint,
   Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (Auto)
 )
@@ -280,7 +280,7 @@ CREATE TABLE ClientStockOpBal (
 GO
 -- Commemorative coins sold to customers (dCommemoCustIsuueTrn).
 CREATE TABLE CommemoCustIsuueTrn (
-  Auto int NOT NULL, DailyAuto int, CommemoCode int, BranchCode int, TrnDate datetime, NoOfUnits int,
+  Auto int NOT NULL, DailyAuto int, CommemoCode varchar(20), BranchCode int, TrnDate datetime, NoOfUnits int,
   FaceValue money, SellValue money, Amount money, InComeAmount money, Opr smallint, EntryTime datetime,
   EntryNode int, Spr smallint, AuthoTime datetime, AuthoNode int, Authorised smallint, Status smallint, PRIMARY KEY (Auto)
 )

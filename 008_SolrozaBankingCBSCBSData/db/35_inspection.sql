@@ -48,7 +48,7 @@ CREATE TABLE ClaimRequest (
 GO
 -- Branches of a courier company (dCourierBranchMaster).
 CREATE TABLE CourierBranchMaster (
-  Code int NOT NULL, BrCode int NOT NULL, BranchName varchar(100), BranchType smallint, Add1 varchar(100),
+  Code int NOT NULL, BrCode int NOT NULL, BranchName varchar(100), BranchType varchar(20), Add1 varchar(100),
   Add2 varchar(100), Add3 varchar(100), City varchar(50), Pin varchar(10), Phone1 varchar(50), Phone2 varchar(50),
   Fax varchar(20), Mobile varchar(100), Email varchar(100), EntryOpr int, EntryNode int, Status smallint,
   EntryDate datetime, CorrOpr int, CorrNode int, CorrDate datetime, PRIMARY KEY (Code, BrCode)
