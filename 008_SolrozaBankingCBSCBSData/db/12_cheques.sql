@@ -196,7 +196,7 @@ CREATE TABLE ChequeBookIndentTrn (
 GO
 -- Cheque book stock per branch and size (dChequeBookStockTrnHO).
 CREATE TABLE chequebookStockMaster (
-  BranchCode int, Pages smallint, OpeningBalance money, Received smallint, Issued smallint
+  BranchCode int, Pages smallint, OpeningBalance int, Received int, Issued int
 )
 GO
 -- Cheque books withdrawn (dChequeBook; Auto is numbered by the server, which the code sets on Oracle only).

@@ -335,7 +335,8 @@ CREATE TABLE CTSDetails (
 GO
 -- CTS file numbers handed out (customerData).
 CREATE TABLE CTSFilIdSequenceid (
-  FileId int, SequenceId int, GeneratedFileName varchar(100), GeneratedTime datetime, Opr smallint
+  FileId int NOT NULL, SequenceId int NOT NULL, GeneratedFileName varchar(100), GeneratedTime datetime, Opr smallint,
+  PRIMARY KEY (FileId, SequenceId)
 )
 GO
 -- CTS cheque images returned (dClearingTransactions).

@@ -238,8 +238,7 @@ CREATE TABLE ClientShareTrans (
   SClientId numeric(18,0), OffMarket smallint, SettlementDate datetime, SettlementNo varchar(30), BDPId varchar(20),
   BClientID numeric(18,0), BatchId int, Status smallint, EntryOpr smallint, EntrySpr smallint, Authorised smallint,
   EntryNode smallint, EntryDate datetime, Particulars varchar(200), Dailytrndate datetime, DailyTrnAuto int,
-  TDBatchID int, BatchNo int, StockExchg varchar(50), ExchangeParkingGLAcno numeric(18,0),
-  ExchangeBrokeragePLAcno numeric(18,0), BuyBrokerageRate numeric(10,4), PRIMARY KEY (Auto)
+  TDBatchID int, BatchNo int, PRIMARY KEY (Auto)
 )
 GO
 -- Capital note bidders (dCapitalBidderMst).
@@ -291,9 +290,10 @@ CREATE TABLE CustScriptBalanceMst (
   PurchaseRate money, Balance money, PRIMARY KEY (Auto)
 )
 GO
--- Stock exchanges a script is listed on (bClientShareTrans).
+-- A stock exchange's parking and brokerage heads and buying brokerage rate (bClientShareTrans).
 CREATE TABLE ExchangeDetails (
-  ScriptCode varchar(20), StockExchg varchar(50), ExchangeCode int
+  ExchangeCode int NOT NULL, ExchangeParkingGLAcno numeric(18,0), ExchangeBrokeragePLAcno numeric(18,0),
+  BuyBrokerageRate decimal(9,4), PRIMARY KEY (ExchangeCode)
 )
 GO
 -- The scripts of a share transfer (dClientShareTrans).
