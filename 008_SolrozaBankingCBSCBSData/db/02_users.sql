@@ -251,3 +251,10 @@ CREATE TABLE BalancePhotoSignAccess (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- The menu of the DC channel (dDC_menulist_net).
+CREATE TABLE DC_menulist_net (
+  Code int NOT NULL, ParentCode int, UserRights varchar(50), MenuLevel smallint, IsTitle smallint,
+  MenuLink varchar(255), MenuMsg varchar(255), FunctionName varchar(100), Progid int, PRIMARY KEY (Code)
+)
+GO

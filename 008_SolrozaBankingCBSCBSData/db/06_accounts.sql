@@ -1242,3 +1242,10 @@ GO
 -- Credits waiting for authorisation on an account, added to its funds with ShadowDr taken off (DTalDd).
 ALTER TABLE AccountMaster ADD ShadowCr money
 GO
+
+-- Charges applied on accounts with a zero balance (dChgAppAcWithZeroBal).
+CREATE TABLE CHGAPPACWITHZEROBAL (
+  Auto int NOT NULL, Acno numeric(18,0), ChargesAmount money, ChargesNo smallint, ChargesPattern int,
+  ChargesApplyDate datetime, Opr smallint, EntryNode int, EntryDate datetime, PRIMARY KEY (Auto)
+)
+GO

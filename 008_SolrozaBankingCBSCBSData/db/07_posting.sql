@@ -427,3 +427,24 @@ CREATE TABLE BackDatedTrans (
   PRIMARY KEY (AutoNo)
 )
 GO
+
+-- Borrowings (CFA) drawn and repaid, with their vouchers (bCFATransactions).
+CREATE TABLE CFATransactions (
+  TrnAuto int NOT NULL, TrnDate datetime, BranchCode int, Acno numeric(18,0), BorrowerAcNo numeric(18,0),
+  RBIAcNo numeric(18,0), CurrentAcNo numeric(18,0), TrnAmount money, CrDr smallint, Particulars varchar(200),
+  ChqNo int, ChqDate datetime, DrawalNo int, DemandNoteNo int, isborrowingTrn smallint, Status smallint,
+  Authorised smallint, EntryNode smallint, Opr smallint, Spr smallint, AuthoNode smallint, DailyAuto int,
+  TDBatchNumber int, RePayGenerete smallint, BalanceInstAmt money, TrnType smallint, Letterno int,
+  LetterDate datetime, OldAcno numeric(18,0), PRIMARY KEY (TrnAuto)
+)
+GO
+-- CFA repayments received (dLoanRepaymentsSchedule).
+CREATE TABLE CFArepaytrn (
+  Acno numeric(18,0), SerialNo int, Amount money, ReceiveDate datetime, TrnAuto int, Status smallint
+)
+GO
+-- Log of DABACS transfers, marked posted by their unique id (dDailytransactions).
+CREATE TABLE dabacsslog (
+  UniqueID varchar(50), Status smallint, BranchCode int, TrnDate datetime, BatchId int, drauto int, crauto int
+)
+GO

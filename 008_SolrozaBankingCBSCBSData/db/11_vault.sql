@@ -137,3 +137,43 @@ CREATE TABLE BimbMaster (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Currency chest entries: one row per chest voucher (bCurrencyChest).
+CREATE TABLE CurrencyChestMast (
+  ChestAuto int NOT NULL, TrnDate datetime, BranchCode int, Acno numeric(18,0), TrnAmount money, Opr smallint,
+  Spr smallint, Authorised smallint, AuthoNode smallint, Status smallint, Indicator smallint, c1 int, c2 int, C5 int,
+  C10 int, cOther int, cotherAmt money, OwnOthr smallint, Particulars varchar(200), PRIMARY KEY (ChestAuto)
+)
+GO
+-- The notes of a currency chest entry by denomination (dCurrencyChest).
+CREATE TABLE CurrencyChestTrans (
+  Auto int NOT NULL, ChestAuto int, BimbNo int, Denomination varchar(50), Notes money, Amount money, PRIMARY KEY (Auto)
+)
+GO
+-- Coins of a currency chest entry (dCurrencyChest).
+CREATE TABLE Coinmaster (
+  c1 int, c2 int, C5 int, C10 int, cOther int, cothAmt money
+)
+GO
+-- Cash-in-transit alerts (dTrnCashIntransit.InsertAlert writes its values by position, in this order).
+CREATE TABLE CashInTransitAlert (
+  Auto bigint NOT NULL, BranchCode int, Acno numeric(18,0), TrnType smallint, CashInAmt money, TransactionLimit money,
+  InsuranceLimit money, ExcessCashInAmt money, EntryTime datetime, Opr int, CurrencyCode varchar(10),
+  CashierTranScrollId int, DailyAuto int, WorkingDate datetime, PRIMARY KEY (Auto)
+)
+GO
+-- Cash-in-transit limits per currency (bCashInTransitParameter); Auto is numbered by the server (the code sets it
+-- on Oracle only).
+CREATE TABLE CashInTransitParameter (
+  Auto int IDENTITY(1,1) NOT NULL, TransactionLimit money, InsuranceLimit money, CurrencyCode varchar(10), PRIMARY KEY (Auto)
+)
+GO
+-- A currency chest's day balance by denomination, notes and coins (bCurrencyChestBalance).
+CREATE TABLE CurrencyChestBalance (
+  TrnDate datetime NOT NULL, OpBalance money, P1 int, P2 int, P5 int, P10 int, P20 int, P50 int, P100 int,
+  P500 int, P1000 int, PC1 int, PC2 int, PC5 int, PC10 int, PCother int, PCOthAmt money, TotalDeposit money,
+  TotalWithdrawal money, Closingbalance money, Bal1 int, Bal2 int, Bal5 int, Bal10 int, Bal20 int, Bal50 int,
+  Bal100 int, Bal500 int, Bal1000 int, BalC1 int, BalC2 int, BalC5 int, BalC10 int, BalCother int,
+  BalCOthAmt money, PRIMARY KEY (TrnDate)
+)
+GO

@@ -110,3 +110,21 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
   (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
 GO
+
+-- Fixed/floating deposit rate patterns (bDepositRatePatternFixedFloat).
+CREATE TABLE DepositRatePatternFixedFloat (
+  Auto int NOT NULL, Code int, Description varchar(100), Month int, Upto1 int, Rate1 decimal(9,4), Upto2 int,
+  Rate2 decimal(9,4), Upto3 int, Rate3 decimal(9,4), Upto4 int, Rate4 decimal(9,4), Upto5 int,
+  Rate5 decimal(9,4), Upto6 int, Rate6 decimal(9,4), Upto7 int, Rate7 decimal(9,4), Upto8 int,
+  Rate8 decimal(9,4), Upto9 int, Rate9 decimal(9,4), Upto10 int, Rate10 decimal(9,4), Month1 smallint,
+  month2 smallint, month3 smallint, month4 smallint, month5 smallint, month6 smallint, month7 smallint,
+  month8 smallint, month9 smallint, month10 smallint, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- Deposits of an account that may be renewed (dDepositmaster.GetDepositRenewableList).
+CREATE TABLE DepositRenewList (
+  Acno numeric(18,0), DepositNumber smallint, Scheme smallint, Name varchar(100), DepositDate datetime,
+  DepositAmount money, MaturityDate datetime, MaturityAmount money, Status smallint, InterestAmount money,
+  InterestPaid money, ReceiptNumber varchar(50)
+)
+GO

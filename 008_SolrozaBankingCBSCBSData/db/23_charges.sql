@@ -274,3 +274,24 @@ CREATE TABLE BCTTTransactions (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- Commission and charge slabs of a charge pattern (bCommission).
+CREATE TABLE Commission (
+  Auto int NOT NULL, ChargesID smallint, ChgType varchar(10), PaternCode smallint, PaternName varchar(100),
+  Slab smallint, FromRS money, ToRS money, Flat money, Base money, Minimum money, PartOf money, Charge money,
+  Percentage money, Round smallint, Maximum money, PRIMARY KEY (Auto)
+)
+GO
+-- Commitment charges worked out on limits (dChargeCalc inserts its values by position, in this order;
+-- Status 1 for a projection, 2 otherwise).
+CREATE TABLE CommitmentChg (
+  BranchCode int, Acno numeric(18,0), TrnDate datetime, Limit money, dp money, MinAmtOfInt money,
+  IntRate decimal(9,4), Actualint money, ReceivedInt money, Status smallint
+)
+GO
+-- Direct charges and their PL heads (dTrnDirectChargesMst).
+CREATE TABLE DirectChargesMst (
+  Auto int NOT NULL, ChargesNo smallint, Charges varchar(100), PLAcNo numeric(18,0), Opr smallint, EntryTime datetime,
+  Status smallint, PRIMARY KEY (Auto)
+)
+GO

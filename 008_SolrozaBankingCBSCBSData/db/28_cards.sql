@@ -502,3 +502,73 @@ CREATE TABLE ATMSwitchMsgDetails (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Card transactions read from a card switch file (dCardTrnDetailFile).
+CREATE TABLE CardTrnDetailFile (
+  AutoNo int NOT NULL, HeaderAutoNo int, ClientBranch varchar(20), CounterBankAccount int, InstitutionNumber bigint,
+  AccountNumber numeric(20,0), RecordDate datetime, TransactionSlip int, AuthorizationNo int,
+  CardNumber numeric(20,0), TransactionDate datetime, DB_Cr_Indicator int, MerchantName varchar(100),
+  MerchantCity varchar(50), MerchantCountry varchar(20), TransactionType int, TransactionClass int, TransactionCategory int,
+  TransactionSource int, TRansactionAmount money, TransactionCurrency int, AccountingAmount money,
+  AccountCurrency int, ScrollID int, TDBatchNumber int, TrnDate datetime, Status smallint, Supervisor int,
+  AuthoNode int, AuthorisedTime datetime, Remarks varchar(255), IsProcessed smallint, ProcessDate datetime,
+  ProcessBy int, Processtime datetime, ProcessNode int, AuditAuto int, PRIMARY KEY (AutoNo)
+)
+GO
+-- Code tables of the card request file (dCustomerCardRequest).
+CREATE TABLE CustomerCardTables (
+  Description varchar(100), TableCode smallint, Code int, TableName varchar(50), CBSTableName varchar(100),
+  CBSFieldName varchar(100), CBSTableCode int
+)
+GO
+-- Card switch files taken in (dCardTrnHeaderFile).
+CREATE TABLE CardTrnHeaderFile (
+  AutoNo int NOT NULL, FileLabel varchar(50), SequenceNumber int, NoOfTransactions int, RecordDate datetime,
+  Identifier varchar(50), TotalAmount money, TrnDate datetime, FileName varchar(200), EntryOpr int,
+  EntryTime datetime, EntryNode int, FileCategory smallint, PRIMARY KEY (AutoNo)
+)
+GO
+-- Card types per language.
+CREATE TABLE CardType (
+  Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
+)
+GO
+-- A customer's cards (dCustomerCardMaster).
+CREATE TABLE CustomerCardMaster (
+  CustNo int NOT NULL, Code smallint NOT NULL, BranchCode int, CardNature smallint, CardType smallint,
+  BankType smallint, CardNumber varchar(20), CardIssueDate datetime, CardExpiryDate datetime, CreditLimit money,
+  CashLimit money, Operator int, Supervisor int, Authorised smallint, Status smallint, UserDeptWiseAutho smallint, PRIMARY KEY (CustNo, Code)
+)
+GO
+-- Card request files made (dCustomerCardReqFiles).
+CREATE TABLE CustomerCardReqFiles (
+  Auto int NOT NULL, CardCategory smallint, RequestType smallint, CreatedFileName varchar(100), FromCustNo int,
+  ToCustNo int, FromDate datetime, ToDate datetime, FromRecNo int, ToRecNo int, CreationOpr int,
+  CreationTime datetime, WorkingDate datetime, SequenceNo int, PRIMARY KEY (Auto)
+)
+GO
+-- Internet and mobile banking limits (bCustNetBankLimits).
+CREATE TABLE CustNetBankLimits (
+  BaseType smallint NOT NULL, Description varchar(100) NOT NULL, CurrencyCode varchar(10) NOT NULL,
+  DailyTrnLimit int, DailyAmountLimit money, MobDailyTrnLimit int, MobDailyAmountLimit money,
+  WeeklyAmountLimit money, MonthlyAmountLimit money, YearlyAmountLimit money, MobWeeklyAmountLimit money,
+  MobMonthlyAmountLimit money, MobYearlyAmountLimit money, PRIMARY KEY (BaseType, Description, CurrencyCode)
+)
+GO
+-- Cards reported lost (dCustomerCardLostDetails); Auto is numbered by the server (the code sets it on Oracle only).
+CREATE TABLE CustomerCardLostDetails (
+  Auto int IDENTITY(1,1) NOT NULL, TrnDate datetime, CustNo int, BranchCode int, Acno numeric(18,0), CardNo numeric(20,0),
+  PrimaryAddOn smallint, BasicCardNo numeric(20,0), VIPFlag smallint, OwnerCode smallint, StartDate datetime,
+  ExpiryDate datetime, EmbossedName varchar(100), CardType smallint, ProductCode smallint, DeliveryDate datetime,
+  LostDate datetime, LostReasion smallint, Particulars varchar(200), Operator int, EntryTime datetime, EntryNode int,
+  Authorised smallint, Supervisor int, AuthorisedTime datetime, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
+)
+GO
+-- First activation dates of a customer's (AcNo 0) or an account's (CustNo 0) channels (dCustomerCards);
+-- AutoNo is numbered by the server (the code sets it on Oracle only).
+CREATE TABLE CustAlertActivationDetails (
+  AutoNo bigint IDENTITY(1,1) NOT NULL, CustNo int, AcNo numeric(18,0), LastModifyOpr int, SelfModified smallint,
+  PullSMSActDate datetime, MobileBankWAPActDate datetime, PushSMSActDate datetime, KioskActDate datetime,
+  NetBankingActDate datetime, PRIMARY KEY (AutoNo)
+)
+GO

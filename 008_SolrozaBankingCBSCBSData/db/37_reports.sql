@@ -7,3 +7,41 @@ CREATE TABLE StoredProcParameters (
     Status tinyint NULL
 )
 GO
+
+-- The goods securing a consumer loan (the consumer goods exception report and DCB statement).
+CREATE TABLE Consumer_Security (
+  BranchCode int, Acno numeric(18,0), LimitNumber smallint, ItemNature varchar(100)
+)
+GO
+-- Deposit insurance codes (reports join on accountcodes.agentcode).
+CREATE TABLE dicgc (
+  Code int NOT NULL, Descr varchar(100), PRIMARY KEY (Code)
+)
+GO
+-- Deposits held as security (reports).
+CREATE TABLE DepositSecMast (
+  DepositAmount money, DepositNumber smallint, MaturityDate datetime, AccountNo numeric(18,0), SecurityId int,
+  SecurityBaseCode smallint
+)
+GO
+-- Messages printed on card statements (dCardTrnDetailFile).
+CREATE TABLE CardStatementMessages (
+  EffectiveDate datetime, Message text, Status smallint
+)
+GO
+-- Card transaction types (dCardTrnDetailFile).
+CREATE TABLE CardTrnTypes (
+  Code int, Description varchar(100)
+)
+GO
+-- Security depreciation/appreciation entered on a loan account (the security shortage reports).
+CREATE TABLE DeprApprHistory (
+  Acno numeric(18,0), OptionType smallint, TrnDate datetime, OldSecurityAmt money, NewSecAmount money,
+  DepAmount money, OldDepDate datetime, NewDepDueDate datetime, Opr int
+)
+GO
+-- The goods bought with a consumer loan (the loan report).
+CREATE TABLE ConsumerLoanSecurity (
+  Acno numeric(18,0), ItemNature varchar(100), BillNo varchar(30), BillDate datetime, TotalValue money
+)
+GO
