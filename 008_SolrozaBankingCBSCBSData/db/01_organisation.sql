@@ -545,3 +545,94 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Statistics masters (bStatistics / dStatistics.TableName): one row per code and language; bStatistics
+-- numbers Code and writes Descr and LangId, saved through UpdateDataTable.
+-- Loan purposes (AccountCodes.Purpose); bStatistics writes no LangId for it, so Code alone is the key.
+CREATE TABLE Purpose (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10),
+  DisplayCode varchar(20),
+  RegDescr varchar(100),
+  RegDispCode varchar(20),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE Occupation (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Relations of nominees, guardians and joint holders (bStatistics writes the two flags for it).
+CREATE TABLE Relation (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  RelationWithMinor smallint,
+  MultipleRelation smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Religion (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  ReligionCode smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE ReFinance (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE RiskFactor (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Referedby (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE RemarkTypes (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE ProfitSharingMst (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Reject reasons (dStatistics reads them by Code alone, without a language).
+CREATE TABLE RejectReasonMaster (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- NRB codes an account carries (Accounts.NrbCode = ID; dNRBCode numbers ID).
+CREATE TABLE NRBCodeMst (
+  ID smallint NOT NULL,
+  Code varchar(20),
+  Descr varchar(100),
+  LangId varchar(10),
+  NPR tinyint,
+  PRIMARY KEY (ID)
+)
+GO

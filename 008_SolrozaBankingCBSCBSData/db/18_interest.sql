@@ -28,3 +28,22 @@ CREATE TABLE RateMaster (
   PRIMARY KEY (Acno, EffectiveDate)
 )
 GO
+
+-- Quarterly receivable products of flexi loan accounts (dDayBegin inserts them by position, the day end
+-- adds each day's product, dIntCalc reads them).
+CREATE TABLE ReceivableProduct (
+  Acno numeric(18,0),
+  QuarterNumber smallint,
+  QuarterStDate datetime,
+  QuarterEndDate datetime,
+  IntYear int,
+  InterestInd7 money,
+  InterestInd7Penal money,
+  UnrecoverCharg money,
+  InsuranceChg money,
+  NPAInterest money,
+  DailyRecProduct money,
+  LastUpdateDate datetime,
+  LastProdCalcDate datetime
+)
+GO

@@ -270,3 +270,55 @@ CREATE TABLE LoanPreCloser (
   Status smallint
 )
 GO
+
+-- Day-end snapshot of every loan's dues and recoveries (dLoanDetails.TransferToLoanOverDueHistory deletes
+-- the day's rows and inserts them again); loan and society reports read it by TrnDate.
+CREATE TABLE OverDueHistory (
+  TrnDate datetime,
+  Acno numeric(18,0),
+  DrawingPower money,
+  LimitAmount money,
+  LimitRenDate datetime,
+  DocRenDate datetime,
+  StockRenDate datetime,
+  InstalmentAmount money,
+  Principle money,
+  DuePrinciple money,
+  DueInterest money,
+  DueCharges money,
+  RecPrinciple money,
+  RecInterest money,
+  RecCharges money,
+  FirstInstDate datetime,
+  NextInstDate datetime,
+  LastDisbDate datetime,
+  NumberOfInst int,
+  DueInstalment int,
+  PaidInstalment int,
+  InstFrequency smallint,
+  InstallmentType smallint,
+  DueSilentInterest money,
+  RecSilentInterest money,
+  DueSilentPenal money,
+  DueSilentCharges money,
+  DuePenal money,
+  RecPenal money,
+  LoanMaturityDate datetime,
+  LoanRepPattern varchar(20),
+  ShadowPrinciple money,
+  ShadowInterest money,
+  ShadowPenal money,
+  ShadowCharges money,
+  CustomerNumber numeric(18,0),
+  AcStatus smallint,
+  OpeningDate datetime,
+  ClosingDate datetime,
+  OpeningBalance money,
+  ClearBalance money,
+  PendingClg money,
+  NPA smallint,
+  NPACode smallint,
+  NPAInterest money,
+  Overdue money
+)
+GO

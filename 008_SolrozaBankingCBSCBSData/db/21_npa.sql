@@ -196,3 +196,140 @@ CREATE TABLE LoanRepaySchHistory (
   Interest money, CreditAmount money, RepaySchdNo smallint, PrincipleBreakUp money, Principlerecv money, InterestRecv money
 )
 GO
+
+-- Older NPA tables that the reports and dNPAIntMaster/dNpaAcMaster/dNpaCal still read beside the iNPA* ones.
+-- Asset classes with their provision rates (dNPAParameter; Status 1 for the classes in use).
+CREATE TABLE NPAParameter (
+  Auto int NOT NULL,
+  Code smallint,
+  Classification varchar(100),
+  AmtProRateLoan money,
+  IntProRateLoan money,
+  AmtProRateAdvance money,
+  IntProRateAdvance money,
+  Operator int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- NPA reasons by number (dNPAReasion).
+CREATE TABLE NPAReasion (
+  Code smallint NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Asset classes by code as the society and deposit reports name them.
+CREATE TABLE NPA (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Sub-classes of an NPA class (bNPASubCode, numbered by Auto).
+CREATE TABLE NPASubCodeMst (
+  Auto int NOT NULL,
+  NPACode smallint,
+  NPASubCode smallint,
+  Name varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Classification records per account (bNpaAcMaster).
+CREATE TABLE NPAAcMaster (
+  Auto int NOT NULL,
+  Branchcode int,
+  Acno numeric(18,0),
+  DateofCal datetime,
+  EffDate datetime,
+  NormalDate datetime,
+  NpaCode smallint,
+  NpaReasion1 smallint,
+  NpaReasion2 smallint,
+  NpaReasion3 smallint,
+  NpaReasion4 smallint,
+  NpaReasion5 smallint,
+  NpaReasion6 smallint,
+  NpaReasion7 smallint,
+  NpaReasion8 smallint,
+  NpaReasion9 smallint,
+  NpaReasion10 smallint,
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Provisions per account (dNPAProvisionMaster; NpaNature 2 principal, else interest).
+CREATE TABLE NPAProvisionMaster (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  DateofCalculation datetime,
+  NpaCode smallint,
+  BaseAmount money,
+  ProvisionRate money,
+  Provision money,
+  NpaNature smallint,
+  NetAmount money,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Interest booked on NPA accounts and what of it came in (bNPAIntMaster).
+CREATE TABLE NPAIntMaster (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  ApplyDate datetime,
+  IntNature smallint,
+  Amount money,
+  EffDate datetime,
+  AmountRec money,
+  LastDtRec datetime,
+  ReverseAmount money,
+  ReverseDate datetime,
+  WaiveAmount money,
+  WaiveDate datetime,
+  NetAmount money,
+  Particular varchar(100),
+  Status smallint,
+  NormalDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Provision heads per account type and class (bNPAProvisionAcTypeMapping).
+CREATE TABLE NPAProvisionAcCtl (
+  Auto int NOT NULL,
+  AcType smallint,
+  CurrencyCode varchar(5),
+  NPACode smallint,
+  ProvisionAcType smallint,
+  NPAProvisionAcNo numeric(18,0),
+  NPAExpenseAcno numeric(18,0),
+  PRIMARY KEY (Auto)
+)
+GO
+-- NPA run snapshot per working day (the NPA report's stored procedure and clsReport3 insert it).
+CREATE TABLE NPAHistory (
+  Acno numeric(18,0),
+  Name varchar(100),
+  Limit money,
+  Sanctdt datetime,
+  Trndate datetime,
+  NoDays int,
+  Nparundate datetime,
+  ClearBalance money,
+  UnservInt money,
+  IntProvRate money,
+  IntProv money,
+  PrinProvRate money,
+  PrinProv money,
+  Classification varchar(100),
+  PriProEqRate money,
+  PriProReqAmount money,
+  NPACode smallint,
+  WorkingDate datetime,
+  Actype smallint,
+  BranchCode int,
+  NPASubCode smallint
+)
+GO
