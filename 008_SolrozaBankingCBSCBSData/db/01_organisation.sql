@@ -636,3 +636,42 @@ CREATE TABLE NRBCodeMst (
   PRIMARY KEY (ID)
 )
 GO
+-- Rate and charge patterns by type (bPatternMaster; PLRRate/RepoRate take Type 2 patterns).
+CREATE TABLE PatternMaster (
+  Type smallint,
+  Code smallint NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Organisations (bOrganizationMaster numbers Code).
+CREATE TABLE OrganizationMaster (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Process locks (dBankParameters locks a branch's operation, dProcessLock lists and releases them);
+-- ProcessLockAuto hands out their numbers through its identity.
+CREATE TABLE ProcessLock (
+  Auto bigint NOT NULL,
+  BranchCode int,
+  LockDate datetime,
+  OperationCode int,
+  OperationDesc varchar(200),
+  LockType smallint,
+  LockTime datetime,
+  LockedBy int,
+  Status smallint,
+  UnlockTime datetime,
+  UnlockType smallint,
+  UnlockBy int,
+  UnlockReason varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE ProcessLockAuto (
+  Auto bigint IDENTITY(1,1) NOT NULL,
+  PRIMARY KEY (Auto)
+)
+GO

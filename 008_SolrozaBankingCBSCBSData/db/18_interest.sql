@@ -47,3 +47,49 @@ CREATE TABLE ReceivableProduct (
   LastProdCalcDate datetime
 )
 GO
+-- Prime lending rates per pattern and period (bPLRRate; saved through UpdateDataTable by pattern and start).
+CREATE TABLE PLRRate (
+  PLRNo smallint NOT NULL,
+  PLRRate decimal(9,4),
+  MinRate decimal(9,4),
+  MaxRate decimal(9,4),
+  MarginRate decimal(9,4),
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  ClearDate datetime,
+  CreateDate datetime,
+  Remarks varchar(255),
+  Operator int,
+  Supervisor int,
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionDate datetime,
+  CorrectionRemark varchar(255),
+  Authorised smallint,
+  PRIMARY KEY (PLRNo, StartingDate)
+)
+GO
+-- Repo rates, laid out as PLRRate (bRepoRate / dREPORate).
+CREATE TABLE RepoRate (
+  PLRNo smallint NOT NULL,
+  PLRRate decimal(9,4),
+  MinRate decimal(9,4),
+  MaxRate decimal(9,4),
+  MarginRate decimal(9,4),
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  ClearDate datetime,
+  CreateDate datetime,
+  Remarks varchar(255),
+  Operator int,
+  Supervisor int,
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionDate datetime,
+  CorrectionRemark varchar(255),
+  Authorised smallint,
+  PRIMARY KEY (PLRNo, StartingDate)
+)
+GO

@@ -634,3 +634,24 @@ CREATE TABLE TrnIncomeLekage (
   PRIMARY KEY (BranchCode, TrnDate, DailyAuto)
 )
 GO
+
+-- Interest rates on OCC/OBC bills by bill type and date (bOCCOBCIntRate).
+CREATE TABLE OCCOBCIntRate (
+  Auto int NOT NULL,
+  BranchCode int,
+  BillType smallint,
+  AdditionDate datetime,
+  EffectiveDate datetime,
+  IntRate decimal(9,4),
+  IsBackDated smallint,
+  IsEffectApplied smallint,
+  Supervisor int,
+  Operator int,
+  Authorised smallint,
+  Status int,
+  AuthoNode int,
+  EntryNode int,
+  AuthoDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -203,3 +203,17 @@ IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (Ac
 GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
 GO
+
+-- Post-dated cheques per account as the account-type transfer moves them (bAcTypeTransfer).
+CREATE TABLE PDC (
+  Acno numeric(18,0),
+  BranchCode int
+)
+GO
+-- Accounts marked for closure by dAcClosing (returns or low balance), Status 0 until closed.
+CREATE TABLE MarkForAcClose (
+  Acno numeric(18,0),
+  TrnDate datetime,
+  Status smallint
+)
+GO

@@ -464,3 +464,14 @@ CREATE TABLE IBTrnLmtMaster (
   PRIMARY KEY (UserId, AcNo)
 )
 GO
+
+-- Card BIN series and their settlement accounts (dMasters, saved by BIN series).
+CREATE TABLE MasterCardAccounts (
+  BinSeries varchar(8) NOT NULL,
+  CurrencyCode varchar(5),
+  AccountCode numeric(18,0),
+  ProductName varchar(100),
+  CardType smallint,
+  PRIMARY KEY (BinSeries)
+)
+GO

@@ -199,3 +199,45 @@ GO
 -- Service types have no screen of their own in the library: the one the utility job pays.
 INSERT INTO UtilServiceType (Code, Descr, LangId) VALUES (1, 'ELECTRICITY', 'en-US')
 GO
+
+-- Tax patterns for other payments (bOthPayTaxPattern).
+CREATE TABLE OthPayTaxPattern (
+  Auto int NOT NULL,
+  PatternNo varchar(20),
+  STaxPatternNo varchar(20),
+  EffectiveFrom datetime,
+  EffectiveTo datetime,
+  PatternDesc varchar(100),
+  Limit money,
+  Rate decimal(9,4),
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsAuthorised smallint,
+  EntryNode int,
+  AuthoriseNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- GL/PL heads open to other payments and their tax patterns (bOthPayGLPLMaster).
+CREATE TABLE OthPayGLPLMaster (
+  GLPLAcNo numeric(18,0) NOT NULL,
+  IsTaxApplicable smallint,
+  TaxPatternNo varchar(20),
+  IsSTaxApplicable smallint,
+  STaxPatternNo varchar(20),
+  Clause varchar(50),
+  CertificateNo varchar(50),
+  ReturnFormNo varchar(50),
+  AcNoForCredit numeric(18,0),
+  TDSRate decimal(9,4),
+  EntryDate datetime,
+  Operator int,
+  EntryNode int,
+  IsAuthorised smallint,
+  Supervisor int,
+  AuthoriseNode int,
+  Status int,
+  PRIMARY KEY (GLPLAcNo)
+)
+GO

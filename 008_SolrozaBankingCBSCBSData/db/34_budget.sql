@@ -251,3 +251,14 @@ IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
   PRIMARY KEY (Acno, DepositNumber, TrnDate)
 )
 GO
+
+-- GL heads taken into the ratio analysis, by ratio code (bRatioAnalysisAccounts; Status 9 = removed).
+CREATE TABLE RatioAnalysisAccounts (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Percentage decimal(9,4),
+  Code smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

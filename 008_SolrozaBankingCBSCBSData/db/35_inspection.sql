@@ -24,3 +24,43 @@ CREATE TABLE RequestQueue (
   ApplicantPinCode numeric(10,0), ApplicantBirthDate datetime
 )
 GO
+
+-- Post-dated cheques taken from a borrower (bPDCTransaction) and the cheques of each (bPDCTransactionDet).
+CREATE TABLE PDCTransaction (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  BranchCode int,
+  TrnDate datetime,
+  TotalAmount money,
+  NoOfCheques int,
+  CollAgentCode int,
+  TrnType smallint,
+  ClgType smallint,
+  BankCode int,
+  ClgBranch int,
+  DrawerName varchar(100),
+  Remarks varchar(255),
+  Status smallint,
+  Opr int,
+  Spr int,
+  EntryNode int,
+  EntryTime datetime,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE PDCTransactionDet (
+  PDCAuto int NOT NULL,
+  SrNo int NOT NULL,
+  ChequeNo varchar(20),
+  ChequeDate datetime,
+  Amount money,
+  Particulars varchar(255),
+  Status smallint,
+  Reason varchar(255),
+  CorrDate datetime,
+  ReturnOpr int,
+  ReturnSpr int,
+  PRIMARY KEY (PDCAuto, SrNo)
+)
+GO

@@ -7,3 +7,18 @@ CREATE TABLE StoredProcParameters (
     Status tinyint NULL
 )
 GO
+
+-- Monitoring/research codes and the accounts mapped to them (bMonitoringResearchcodeMst, bReseachcodeAcMapping).
+CREATE TABLE MonitoringResearchCodeMst (
+  Code int NOT NULL,
+  AlphaCode varchar(20),
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE ReseachCodeAcMapping (
+  AcNo numeric(18,0) NOT NULL,
+  ResearchCode int,
+  PRIMARY KEY (AcNo)
+)
+GO
