@@ -675,3 +675,11 @@ CREATE TABLE ProcessLockAuto (
   PRIMARY KEY (Auto)
 )
 GO
+-- Messages shown to users (MsgMstData; a message may run over several rows of one MsgNo).
+CREATE TABLE MsgMst (
+  MsgNo smallint,
+  MsgDate datetime,
+  MsgTitle varchar(100),
+  MsgSubject varchar(500)
+)
+GO

@@ -208,3 +208,65 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (1, 'EN-US', 'MASTERS', 'MST'),
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
+
+-- Reasons given when a user rejects an entry (bRejectReasonTrn; numbered by the server).
+CREATE TABLE RejectReasonTrn (
+  ReasonAuto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  ProgId int,
+  DailyAuto int,
+  AcNo numeric(18,0),
+  CustNo int,
+  Opr int,
+  ReasonCode varchar(50),
+  Remarks varchar(255),
+  KeyField1 varchar(50),
+  KeyField2 varchar(50),
+  TerminalId int,
+  Status smallint,
+  PRIMARY KEY (ReasonAuto)
+)
+GO
+-- Menus of the report module with their names per language (dRM_menulist_net).
+CREATE TABLE RM_menulist_net (
+  Code int NOT NULL,
+  ParentCode int,
+  FunctionName varchar(100),
+  MenuLevel smallint,
+  IsTitle smallint,
+  MenuLink varchar(255),
+  MenuMsg varchar(255),
+  UserRights varchar(50),
+  TermRights varchar(50),
+  ProgID int,
+  AllowedByBank smallint,
+  AllowOtherBranchDefault smallint,
+  AllowOtherBranch smallint,
+  AllowOffLineDefault smallint,
+  AllowOffiline smallint,
+  LocationRights varchar(20),
+  MenuType smallint,
+  ReportServerRights varchar(50),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE RM_MenufunctionNames (
+  Code int NOT NULL,
+  LangId varchar(10) NOT NULL,
+  FunctionName varchar(100),
+  AlphaCode varchar(20),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Functions that ask for a password before they run, by sub code (bPasswordReqMaster, dCommon).
+CREATE TABLE PasswordReqMaster (
+  MenuGroup smallint,
+  Code int,
+  SubCode int NOT NULL,
+  FunctionName varchar(100),
+  FunctionOption varchar(100),
+  UserRights varchar(50),
+  TermRights varchar(50),
+  PRIMARY KEY (SubCode)
+)
+GO

@@ -1218,3 +1218,14 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (12, 3, 'OpeningBalance', 0, 'OpeningBalance', 'Balances', 1),
   (12, 4, 'ClosingBalance', 0, 'ClosingBalance', 'Balances', 1)
 GO
+
+-- Account types whose minimum balance is watched (bMinBalanceAcMapping).
+CREATE TABLE MinBalanceAcTypeMapping (
+  Auto int NOT NULL,
+  AcTypeCode int,
+  AcTypeName varchar(100),
+  CurrencyCode varchar(10),
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO

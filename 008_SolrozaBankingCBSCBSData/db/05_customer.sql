@@ -888,3 +888,22 @@ CREATE TABLE CustAdditionalInfo (
   TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
 )
 GO
+
+-- Partners of a customer firm (bCustomerPartners / dCustomerPartner, saved by PartnerNo).
+CREATE TABLE PartnerEntry (
+  PartnerNo int NOT NULL,
+  Branchcode int,
+  CustomerNo int,
+  Name varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  City varchar(50),
+  PinCode varchar(10),
+  Relation smallint,
+  BirthDate datetime,
+  Percentage decimal(9,4),
+  Status smallint,
+  PRIMARY KEY (PartnerNo)
+)
+GO

@@ -987,3 +987,24 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (3, 139, 'LogNumber', 0, 'LogNumber', 'AccountMaster', 1),
   (3, 140, 'ApplicationNumber', 0, 'ApplicationNumber', 'AccountMaster', 1)
 GO
+
+-- Photo and signature of a power-of-attorney holder (bPowerOfAttorneyPhotoSign).
+CREATE TABLE PowerOfAttorneyPhotoSign (
+  Auto int NOT NULL,
+  Branchcode int,
+  PowerOfAttorneyAuto int,
+  Photo image,
+  Sign image,
+  OldPhoto image,
+  OldSign image,
+  Opr int,
+  Spr int,
+  EntryDate datetime,
+  EntryNode int,
+  AuthoDate datetime,
+  AuthoNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -121,3 +121,23 @@ CREATE TABLE TrnCurrencyConversion (
   PRIMARY KEY (Auto, BranchCode)
 )
 GO
+
+-- Cash lost in a robbery and its posting references (bRobberyTrn).
+CREATE TABLE RobberyTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  AcNo numeric(18,0),
+  Amount money,
+  Particulars varchar(255),
+  RefCashierAuto int,
+  RefDailyAuto int,
+  Opr int,
+  EntryNode int,
+  Spr int,
+  AuthoNode int,
+  Authorised int,
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -150,3 +150,22 @@ CREATE TABLE ProductIntegration (
   PRIMARY KEY (Code)
 )
 GO
+
+-- MICR transaction codes and their cheque series (bMICRTransactionCode); the last cheque number per branch.
+CREATE TABLE MICRTransactionCode (
+  TrnCode smallint NOT NULL,
+  Description varchar(100),
+  InwdClgByServiceBr smallint,
+  BaseType varchar(20),
+  LastChequeNumber int,
+  Series varchar(20),
+  PRIMARY KEY (TrnCode)
+)
+GO
+CREATE TABLE MICRTransactionCodeBr (
+  BranchCode int NOT NULL,
+  TrnCode smallint NOT NULL,
+  LastChequeNumber int,
+  PRIMARY KEY (BranchCode, TrnCode)
+)
+GO

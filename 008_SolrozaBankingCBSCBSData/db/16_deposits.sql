@@ -110,3 +110,14 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
   (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
 GO
+
+-- Monthly contributions of a pension-linked deposit (bFdInterest reads bonus rate and withdrawals per month).
+CREATE TABLE PELContribution (
+  Acno numeric(18,0),
+  PeriodYear int,
+  PeriodMonth smallint,
+  InstDate datetime,
+  BonusRate decimal(9,4),
+  NoofWith int
+)
+GO

@@ -146,3 +146,29 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
   (31, 'INR', 6, 'PUBLIC PROVIDENT FUND', 'PPF', 'P', 'M', 180, 180, 500, 150000, 1)
 GO
+
+-- Recurring-deposit agents per branch (bRDAgent, saved by branch and agent code).
+CREATE TABLE RDAgent (
+  BranchCode int NOT NULL,
+  Code int NOT NULL,
+  AgentName varchar(100),
+  Indicator smallint,
+  AccountCode numeric(18,0),
+  CollectionAccount numeric(18,0),
+  EntryDate datetime,
+  LastCreditDate datetime,
+  CommPattern varchar(20),
+  CommSubPatternNo varchar(20),
+  CommPatternForLien varchar(20),
+  CommSubPatternNoForLien varchar(20),
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  SecurityDepAcno numeric(18,0),
+  TDSApplicable smallint,
+  AllowDebit money,
+  LoginID varchar(50),
+  LoginPSW varchar(100),
+  PRIMARY KEY (BranchCode, Code)
+)
+GO

@@ -254,3 +254,25 @@ GO
 -- data whose code is a security nature).
 INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO
+
+-- Rating revisions of a borrower's rate and limit (bRATINGREVISION, numbered by Code).
+CREATE TABLE RatingRevision (
+  Code int NOT NULL,
+  CBSAcNo numeric(18,0),
+  ApprovalDate datetime,
+  OldRate decimal(9,4),
+  NewRate decimal(9,4),
+  OldLimit money,
+  NewLimit money,
+  OldGrade smallint,
+  NewGrade smallint,
+  ApplyDate datetime,
+  Opr int,
+  Spr int,
+  NodeId int,
+  Status smallint,
+  Authorised smallint,
+  AuthoNode int,
+  PRIMARY KEY (Code)
+)
+GO

@@ -300,7 +300,7 @@ GO
 CREATE TABLE NPAProvisionAcCtl (
   Auto int NOT NULL,
   AcType smallint,
-  CurrencyCode varchar(5),
+  CurrencyCode varchar(10),
   NPACode smallint,
   ProvisionAcType smallint,
   NPAProvisionAcNo numeric(18,0),

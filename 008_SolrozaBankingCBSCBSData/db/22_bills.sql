@@ -655,3 +655,10 @@ CREATE TABLE OCCOBCIntRate (
   PRIMARY KEY (Auto)
 )
 GO
+-- Banks of outward collections (bOCCBankMaster).
+CREATE TABLE OCCBankMaster (
+  BankCode int NOT NULL,
+  BankName varchar(100),
+  PRIMARY KEY (BankCode)
+)
+GO

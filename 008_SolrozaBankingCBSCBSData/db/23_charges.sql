@@ -219,3 +219,15 @@ CREATE TABLE STaxApplyLog (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+
+-- Turnover-based other charges per account type (bOtherChgPattern).
+CREATE TABLE OtherChgPattern (
+  AcType smallint NOT NULL,
+  ChargesType smallint NOT NULL,
+  NoofTimesTO smallint,
+  ChargesPer decimal(9,4),
+  PLAcNo numeric(18,0),
+  LimitDP smallint,
+  PRIMARY KEY (AcType, ChargesType)
+)
+GO

@@ -468,10 +468,46 @@ GO
 -- Card BIN series and their settlement accounts (dMasters, saved by BIN series).
 CREATE TABLE MasterCardAccounts (
   BinSeries varchar(8) NOT NULL,
-  CurrencyCode varchar(5),
+  CurrencyCode varchar(10),
   AccountCode numeric(18,0),
   ProductName varchar(100),
   CardType smallint,
   PRIMARY KEY (BinSeries)
+)
+GO
+-- Mobile banking users by customer (bMBUserMaster).
+CREATE TABLE MBUserMaster (
+  CustID int NOT NULL,
+  Pin varchar(100),
+  IsPinGenerated smallint,
+  IsPinPrinted smallint,
+  NoofTimesPinPrinted smallint,
+  NoofTimesPinChanged smallint,
+  Status smallint,
+  Authorised smallint,
+  PinGeneratedOpr int,
+  PinGeneratedDateTime datetime,
+  PinPrintedOpr int,
+  PinPrintedDateTime datetime,
+  PinChangeDateTime datetime,
+  GroupTrfAllow smallint,
+  ThirdPartyTrfAllow smallint,
+  UtilityPayAllow smallint,
+  PRIMARY KEY (CustID)
+)
+GO
+-- SMS banking requests and replies (bMobileLog, numbered by Auto).
+CREATE TABLE MobileLog (
+  Auto int NOT NULL,
+  StartDate datetime,
+  AcNo numeric(18,0),
+  MobileNo varchar(20),
+  SMSRec varchar(500),
+  SMSSend varchar(500),
+  EndDate datetime,
+  Status smallint,
+  Balance money,
+  ProviderID smallint,
+  PRIMARY KEY (Auto)
 )
 GO

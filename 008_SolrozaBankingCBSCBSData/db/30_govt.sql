@@ -241,3 +241,45 @@ CREATE TABLE OthPayGLPLMaster (
   PRIMARY KEY (GLPLAcNo)
 )
 GO
+-- OLTAS direct-tax challans (bOLTASTransactions) and the minor heads they name (dMinorHead).
+CREATE TABLE OLTASTransactions (
+  Auto int NOT NULL,
+  BranchCode int,
+  TransNo int,
+  TransDate datetime,
+  BenfAcno numeric(18,0),
+  PartyName varchar(100),
+  AssessmentYear int,
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  Address4 varchar(100),
+  Address5 varchar(100),
+  State smallint,
+  PinCode int,
+  MinorHead smallint,
+  PayNature varchar(50),
+  BaseTax money,
+  SurCharge money,
+  PayCode1 varchar(20),
+  PayCode2 varchar(20),
+  PayCode3 varchar(20),
+  Amount1 money,
+  Amount2 money,
+  Amount3 money,
+  BranchScrollId varchar(50),
+  Authorised smallint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  EntryNode smallint,
+  AuthorisationNode smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE MinorHead (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

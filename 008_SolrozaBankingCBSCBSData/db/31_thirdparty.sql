@@ -138,3 +138,34 @@ CREATE TABLE CommemoRativeMst (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Mutual fund schemes under a fund (MFMaster code in SubType); the column is spelt Descriptioin in all the code's SQL.
+CREATE TABLE MFScheme (
+  Code int NOT NULL,
+  Descriptioin varchar(100),
+  SubType int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Portfolio management clients (bPMMaster, numbered by Auto).
+CREATE TABLE PMMaster (
+  Auto int NOT NULL,
+  PMID bigint,
+  CustNo int,
+  AcNo numeric(18,0),
+  DPID varchar(20),
+  ClientID bigint,
+  RegistrationDate datetime,
+  Amount money,
+  Utilised money,
+  ReturnOpt smallint,
+  InvestmentOpt smallint,
+  AssignTo int,
+  EntryDate datetime,
+  LastUtilisedDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -90,3 +90,14 @@ CREATE TABLE SecurityNature (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Accounts taking part in profit sharing, by sharing code (bProfitSharingAccounts).
+CREATE TABLE ProfitSharingAccounts (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  Percentage decimal(9,4),
+  Code smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

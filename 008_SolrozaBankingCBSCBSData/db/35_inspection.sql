@@ -52,7 +52,7 @@ GO
 CREATE TABLE PDCTransactionDet (
   PDCAuto int NOT NULL,
   SrNo int NOT NULL,
-  ChequeNo varchar(20),
+  ChequeNo int,
   ChequeDate datetime,
   Amount money,
   Particulars varchar(255),
@@ -62,5 +62,78 @@ CREATE TABLE PDCTransactionDet (
   ReturnOpr int,
   ReturnSpr int,
   PRIMARY KEY (PDCAuto, SrNo)
+)
+GO
+-- Inspection questions and the questions asked per branch grade (bQuestionMaster, bQuestionMapping).
+CREATE TABLE QuestionMaster (
+  Code int NOT NULL,
+  Descr varchar(255),
+  QuesType smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  Nature smallint,
+  Template varchar(255),
+  PeriodInDays smallint,
+  DaysDescr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE QuestionMapping (
+  Auto int NOT NULL,
+  BrGrade smallint,
+  Ques1 smallint,
+  Ques2 smallint,
+  Ques3 smallint,
+  Ques4 smallint,
+  Ques5 smallint,
+  Ques6 smallint,
+  Ques7 smallint,
+  Ques8 smallint,
+  Ques9 smallint,
+  Ques10 smallint,
+  Ques11 smallint,
+  Ques12 smallint,
+  Ques13 smallint,
+  Ques14 smallint,
+  Ques15 smallint,
+  Ques16 smallint,
+  Ques17 smallint,
+  Ques18 smallint,
+  Ques19 smallint,
+  Ques20 smallint,
+  Ques21 smallint,
+  Ques22 smallint,
+  Ques23 smallint,
+  Ques24 smallint,
+  Ques25 smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Letters returned by the post (bReturnedPost).
+CREATE TABLE ReturnedPost (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  PostDate datetime,
+  ReturnedDate datetime,
+  ReturnReason varchar(255),
+  ReturnEntryOpr int,
+  ReturnEntrySpr int,
+  ReturnAuthorised smallint,
+  ReturnAuthoDate datetime,
+  Status smallint,
+  ReversalRemarks varchar(255),
+  ReverseEntryOpr int,
+  ReverseEntrySpr int,
+  ReverseEntryDate datetime,
+  ReverseAuthoDate datetime,
+  ReverseAuthorised smallint,
+  PRIMARY KEY (Auto)
 )
 GO
