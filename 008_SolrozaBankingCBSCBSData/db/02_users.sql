@@ -270,3 +270,47 @@ CREATE TABLE PasswordReqMaster (
   PRIMARY KEY (SubCode)
 )
 GO
+-- Earlier passwords of a user (dUsers checks the last ones on a change).
+CREATE TABLE PasswordHistory (
+  UserId varchar(20),
+  OldPassword varchar(100),
+  ChangeDate datetime
+)
+GO
+-- Password resets asked for and done (dUserForgetPassword; numbered by the server).
+CREATE TABLE PasswordResetDetail (
+  UAuto int IDENTITY(1,1) NOT NULL,
+  Code int,
+  AlphaCode varchar(20),
+  BranchCode int,
+  ToBranchCode int,
+  Status smallint,
+  EntryOperatorId int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryIpAddress varchar(50),
+  AuthoOperatorId int,
+  AuthoDate datetime,
+  AuthoNode int,
+  AuthoIpAddress varchar(50),
+  ResetOperatorId int,
+  ResetDate datetime,
+  ResetNode int,
+  ResetIpAddress varchar(50),
+  AcceptOpr int,
+  AcceptDate datetime,
+  TrfOpr int,
+  TrfSpr int,
+  TrfDate datetime,
+  UserCode int,
+  WorkingDate datetime,
+  PRIMARY KEY (UAuto)
+)
+GO
+-- Which reject reasons a program offers (dAuthorizationMast).
+CREATE TABLE RejectReasonMapping (
+  ProgId int NOT NULL,
+  Code smallint NOT NULL,
+  PRIMARY KEY (ProgId, Code)
+)
+GO

@@ -907,3 +907,13 @@ CREATE TABLE PartnerEntry (
   PRIMARY KEY (PartnerNo)
 )
 GO
+-- Accounts of a customer marked retired (dCustomer), Status 1 once dealt with.
+CREATE TABLE RetireEmployeeAc (
+  CustNo int,
+  AcNo numeric(18,0),
+  DepositNumber int,
+  Status smallint,
+  Opr int,
+  EntryNode int
+)
+GO

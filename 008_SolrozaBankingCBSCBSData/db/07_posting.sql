@@ -400,3 +400,11 @@ CREATE TABLE OffLineLimits (
   Authorised smallint
 )
 GO
+
+-- Voucher reject codes (dExceptionalProcedure names each by Description).
+CREATE TABLE RejectCode (
+  Code smallint NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

@@ -470,3 +470,29 @@ CREATE TABLE RemitTransaction (
   PRIMARY KEY (BranchCode, BatchNo)
 )
 GO
+
+-- Reasons an RTGS/NEFT message is returned (dRTGSOutTransactions lists Status 1 ones).
+CREATE TABLE MessageReason (
+  CodeNo smallint NOT NULL,
+  Reason varchar(200),
+  Status smallint,
+  PRIMARY KEY (CodeNo)
+)
+GO
+-- Imported bank/IFSC list before dRTGSBankMaster copies it into RTGSBankMaster.
+CREATE TABLE RTGSBankMasterMain (
+  Auto int,
+  BankCode varchar(11),
+  BankName varchar(100),
+  BranchName varchar(100),
+  BankAddr varchar(255),
+  AllowRTGS smallint,
+  AllowNEFT smallint,
+  Centre varchar(50),
+  District varchar(50),
+  State varchar(50),
+  Contact1 varchar(50),
+  Contact2 varchar(50),
+  Contact3 varchar(50)
+)
+GO

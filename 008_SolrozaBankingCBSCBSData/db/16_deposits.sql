@@ -121,3 +121,19 @@ CREATE TABLE PELContribution (
   NoofWith int
 )
 GO
+-- Minor JPS deposits turned to PEL on majority or excess withdrawal (dDayBegin.ConvertJPSToPEL inserts by
+-- position after the server-numbered Auto; authorised through dAuthorisation).
+CREATE TABLE MHCJPSToPEL (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  JPSAcNo numeric(18,0),
+  PELAcNo numeric(18,0),
+  JPSBalance money,
+  Reason smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -322,3 +322,13 @@ CREATE TABLE OverDueHistory (
   Overdue money
 )
 GO
+-- Monthly recovery targets given to employees (recovery report).
+CREATE TABLE RecoveryAllotment (
+  EmpCode int,
+  Acno numeric(18,0),
+  RecMonth smallint,
+  RecYear int,
+  Balance money,
+  RecoveryTarget money
+)
+GO

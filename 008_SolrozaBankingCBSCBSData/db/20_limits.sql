@@ -276,3 +276,30 @@ CREATE TABLE RatingRevision (
   PRIMARY KEY (Code)
 )
 GO
+-- Premises taken as security for a limit (society and loan reports).
+CREATE TABLE PremisesSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  PremisesType smallint,
+  Area varchar(100),
+  SecurityValue money,
+  ProNoteNo varchar(50),
+  TotalValue money,
+  MarketValue money,
+  TaxRecDt datetime,
+  TaxPaidUpto datetime,
+  TaxFrom datetime,
+  TaxAmount money,
+  Status smallint
+)
+GO
+-- Property details of a security (clsReport3 joins them to SecurityMaster).
+CREATE TABLE PropertySecMast (
+  SecurityId int,
+  SecurityBaseCode smallint,
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100)
+)
+GO

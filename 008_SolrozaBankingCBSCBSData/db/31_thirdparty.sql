@@ -169,3 +169,36 @@ CREATE TABLE PMMaster (
   PRIMARY KEY (Auto)
 )
 GO
+-- Portfolio management orders per client and day (dPMTransaction, numbered by Auto).
+CREATE TABLE PMTransaction (
+  Auto int NOT NULL,
+  SrNo int,
+  TrnDate datetime,
+  PMID bigint,
+  Type int,
+  SubType varchar(20),
+  Suggested money,
+  Approved money,
+  Sell money,
+  MinPrice money,
+  MaxPrice money,
+  ExecutionAmount money,
+  NoofUnits decimal(18,4),
+  PurchaseAuto bigint,
+  EntryDate datetime,
+  LastUpdatedDate datetime,
+  ExecutionDate datetime,
+  Executed smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Bullion types portfolio orders name under Type 4.
+CREATE TABLE MFBullionTypes (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

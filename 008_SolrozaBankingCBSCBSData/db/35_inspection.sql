@@ -137,3 +137,34 @@ CREATE TABLE ReturnedPost (
   PRIMARY KEY (Auto)
 )
 GO
+-- Advice letters and certificates (PRT) and when they print (bPrtDetails).
+CREATE TABLE PRTDetails (
+  Code int NOT NULL,
+  PrtType smallint,
+  PrtName varchar(100),
+  Description varchar(255),
+  ForwardMonth smallint,
+  ForwardDays smallint,
+  BackStartMonth smallint,
+  BackStartDays smallint,
+  BackEndMonth smallint,
+  BackEndDays smallint,
+  BranchGrade smallint,
+  PrintWhen varchar(50),
+  SavingAc smallint,
+  CurrentAc smallint,
+  AdvanceAc smallint,
+  LoanAc smallint,
+  FixedAc smallint,
+  Locker smallint,
+  Obc smallint,
+  Ibc smallint,
+  Occ smallint,
+  Icc smallint,
+  BGLC smallint,
+  AmountStartRange money,
+  AmountEndRange money,
+  Remark varchar(255),
+  PRIMARY KEY (Code)
+)
+GO
