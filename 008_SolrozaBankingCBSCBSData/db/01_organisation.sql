@@ -683,3 +683,37 @@ CREATE TABLE MsgMst (
   MsgSubject varchar(500)
 )
 GO
+-- Hamlets of the land-development bank's area (dLDB), one row per code and language.
+CREATE TABLE Majhara (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  GramCode smallint,
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Products switched on per branch and their own day end/begin (bProductStatus).
+CREATE TABLE ProductStatus (
+  Code int NOT NULL,
+  BranchCode int NOT NULL,
+  Applicable smallint,
+  Dayend smallint,
+  DayendDate datetime,
+  DayEndNode int,
+  DayEndUserID varchar(20),
+  DayBegin smallint,
+  DayBeginDate datetime,
+  DayBeginUserID varchar(20),
+  PRIMARY KEY (Code, BranchCode)
+)
+GO
+-- Account closure triggers per account type and currency (bMarkAcCloseParameter).
+CREATE TABLE MarkAcCloseParameter (
+  AcType int NOT NULL,
+  Currency varchar(10) NOT NULL,
+  NoofInwardChqRtn int,
+  NoofOutwardChqRtn int,
+  MinimumBalNotMaitained int,
+  PRIMARY KEY (AcType, Currency)
+)
+GO

@@ -314,3 +314,25 @@ CREATE TABLE RejectReasonMapping (
   PRIMARY KEY (ProgId, Code)
 )
 GO
+-- Password resets done (dUsers.AddInPasswordResetHistory; numbered by the server).
+CREATE TABLE PasswordResetHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  UserAlpha varchar(20),
+  UserCode int,
+  ResetTime datetime,
+  WorkingDate datetime,
+  Operator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Portal applications a user may reach (dPortalInfo, numbered from 1001).
+CREATE TABLE PortalInfo (
+  Code int NOT NULL,
+  BranchDetail varchar(255),
+  Remark varchar(255),
+  Status int,
+  PRIMARY KEY (Code)
+)
+GO

@@ -1008,3 +1008,18 @@ CREATE TABLE PowerOfAttorneyPhotoSign (
   PRIMARY KEY (Auto)
 )
 GO
+-- Witnesses to a nomination (dNomineeWitness numbers Auto per branch).
+CREATE TABLE NomineeWitness (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0),
+  Name varchar(100),
+  Address1 varchar(100),
+  PhoneNo varchar(20),
+  CreatedOn datetime,
+  ModifiedOn datetime,
+  Flag smallint,
+  Status smallint,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO

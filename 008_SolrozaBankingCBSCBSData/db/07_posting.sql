@@ -408,3 +408,25 @@ CREATE TABLE RejectCode (
   PRIMARY KEY (Code)
 )
 GO
+-- Particulars of a voucher changed after entry (bParticularChangeLog).
+CREATE TABLE ParticularChangeLog (
+  Auto int NOT NULL,
+  TrnAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  Particulars varchar(255),
+  NewParticulars varchar(255),
+  EntryDateTime datetime,
+  EntryNode int,
+  EntryOperator int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Reasons a voucher went to a higher passing level (TrnPassingInd.ReasonCode).
+CREATE TABLE PassingReason (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

@@ -169,3 +169,21 @@ CREATE TABLE MICRTransactionCodeBr (
   PRIMARY KEY (BranchCode, TrnCode)
 )
 GO
+-- Cheque books returned from branches (bReturnInwardChqTrn).
+CREATE TABLE ReturnInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  Pages smallint,
+  StartNo int,
+  NoofBooks int,
+  RcdOperator int,
+  RcdEntryDate datetime,
+  RcdSupervisor int,
+  RcdAuthoDate datetime,
+  RcdAuthorised smallint,
+  Status smallint,
+  Despatch smallint,
+  DespatchAutho smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -496,3 +496,20 @@ CREATE TABLE RTGSBankMasterMain (
   Contact3 varchar(50)
 )
 GO
+-- Inward RTGS/NEFT files taken in (report on RTGSNEFTInTrn by FileId).
+CREATE TABLE RTGSNEFTInFileDetails (
+  Auto int NOT NULL,
+  FileName varchar(255),
+  ImpDate datetime,
+  TotalRec int,
+  ProcessedBy int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Pay orders marked for release (dPickList leaves them out of the list).
+CREATE TABLE PayOrderReleaseMarking (
+  BranchCode int,
+  TrnDate datetime,
+  InstrumentNumber int
+)
+GO

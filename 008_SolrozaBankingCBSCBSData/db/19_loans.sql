@@ -332,3 +332,9 @@ CREATE TABLE RecoveryAllotment (
   RecoveryTarget money
 )
 GO
+-- Repayment extensions (dRepaymentExtension numbers Auto; the code names no other column).
+CREATE TABLE RepaymentExtension (
+  Auto int NOT NULL,
+  PRIMARY KEY (Auto)
+)
+GO

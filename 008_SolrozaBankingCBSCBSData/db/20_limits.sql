@@ -303,3 +303,19 @@ CREATE TABLE PropertySecMast (
   Add3 varchar(100)
 )
 GO
+-- Credit line of a region under a bank credit line (bRegionCreditLine).
+CREATE TABLE RegionCreditLine (
+  BankCrLineNo int NOT NULL,
+  RegionCode int NOT NULL,
+  BranchCode int,
+  Amount money,
+  UsedAmount money,
+  Status smallint,
+  Authorised smallint,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(255),
+  EntryDatetime datetime,
+  PRIMARY KEY (BankCrLineNo, RegionCode)
+)
+GO

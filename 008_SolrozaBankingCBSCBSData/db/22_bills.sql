@@ -662,3 +662,13 @@ CREATE TABLE OCCBankMaster (
   PRIMARY KEY (BankCode)
 )
 GO
+-- Excess days of an OCC bill carried into the next year (bocc.AddDataToProvTable).
+CREATE TABLE NextYearBillInt (
+  BillNo int,
+  BillCtrlType smallint,
+  BillYear int,
+  NoOfDaysInExcess int,
+  ExcessAmount money,
+  YearEndDate datetime
+)
+GO

@@ -134,3 +134,12 @@ CREATE TABLE IncomeTax (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Income-tax slabs for deposit TDS (bMHCFDTDS, by IncomeTax code).
+CREATE TABLE MHCFDTDS (
+  Code smallint NOT NULL,
+  Rate decimal(9,4),
+  Amount money,
+  PRIMARY KEY (Code)
+)
+GO

@@ -511,3 +511,38 @@ CREATE TABLE MobileLog (
   PRIMARY KEY (Auto)
 )
 GO
+-- Which messages of an SMS request went to which customer account (dMobileLog).
+CREATE TABLE MobileLogDetails (
+  AutoNo int NOT NULL,
+  MobileLogAuto int,
+  CustNo int,
+  AcNo numeric(18,0),
+  MobileNo varchar(20),
+  SentStatus smallint,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Mobile banking registrations by mobile number (bMobile).
+CREATE TABLE MBMaster (
+  MobileNo varchar(20) NOT NULL,
+  PrimaryAcNo numeric(18,0),
+  SecondaryAcNo1 numeric(18,0),
+  SecondaryAcNo2 numeric(18,0),
+  SecondaryAcNo3 numeric(18,0),
+  SecondaryAcNo4 numeric(18,0),
+  SecondaryAcNo5 numeric(18,0),
+  ActivationDate datetime,
+  ActivationRemarks varchar(255),
+  DeActivationDate datetime,
+  DeActivationRemarks varchar(255),
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  EntryTime datetime,
+  EntryNode int,
+  AuthorisationTime datetime,
+  AuthorisationNode int,
+  PRIMARY KEY (MobileNo)
+)
+GO

@@ -83,3 +83,26 @@ CREATE TABLE SuspiciousCustomer (
   PRIMARY KEY (autoid)
 )
 GO
+
+-- Changes of an account's risk category (bRiskCategoryHistory).
+CREATE TABLE RiskCategoryHistory (
+  AutoNo int NOT NULL,
+  AcNo numeric(18,0),
+  OldDrRiskCategory smallint,
+  NewDrRiskCategory smallint,
+  DrTurnOver money,
+  OldCrRiskCategory smallint,
+  NewCrRiskCategory smallint,
+  CrTurnOver money,
+  OldRiskCategoryTran smallint,
+  NewRiskCategoryTran smallint,
+  ChangeBy smallint,
+  EntryOpr int,
+  EntryNode int,
+  EntryDate datetime,
+  EntryTime datetime,
+  LastAutoNo int,
+  DailyAuto int,
+  PRIMARY KEY (AutoNo)
+)
+GO

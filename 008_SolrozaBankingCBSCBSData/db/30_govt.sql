@@ -283,3 +283,17 @@ CREATE TABLE MinorHead (
   PRIMARY KEY (Code)
 )
 GO
+-- Account mobile recharges are paid from, per currency (bMobileRechargePara).
+CREATE TABLE MobileRechargePara (
+  CurrencyCode varchar(10) NOT NULL,
+  AcNo numeric(18,0),
+  PRIMARY KEY (CurrencyCode)
+)
+GO
+-- Receipt accounting codes of government challans (dGovtChallanMaster).
+CREATE TABLE RACodeMaster (
+  FullRaCode varchar(50),
+  Description varchar(255),
+  Subhead int
+)
+GO

@@ -262,3 +262,76 @@ CREATE TABLE RatioAnalysisAccounts (
   PRIMARY KEY (Auto)
 )
 GO
+-- Statistical return working figures (dGLStatisticRep; dates held as yyyyMMdd numbers).
+CREATE TABLE NDTLData (
+  ANNX1NO int,
+  Descr varchar(255),
+  ANNX1DT int,
+  Amount money,
+  ANNX1FLAG varchar(10),
+  AmountWORnd money,
+  AmountInHN money,
+  AmountInTH money,
+  AmountInLac money,
+  AmountInCr money
+)
+GO
+CREATE TABLE RptGLPLSt (
+  RepNo smallint NOT NULL,
+  RptFormat smallint,
+  PRIMARY KEY (RepNo)
+)
+GO
+CREATE TABLE RptGLStatistic (
+  RepNo smallint,
+  RepDate int,
+  RoundOff smallint,
+  WithDecimal smallint,
+  RepDate2 int,
+  RepDate3 int,
+  RepDate4 int,
+  RepDate5 int,
+  RepDate6 int,
+  RepDate7 int,
+  RepDate8 int,
+  RepDate9 int,
+  RepDate10 int
+)
+GO
+CREATE TABLE RptGLStManual (
+  RepNo smallint,
+  RepDate int,
+  ALMNo int,
+  Amount money
+)
+GO
+-- When the MIS extracts run and when each last ran (bMisFrequency; one row).
+CREATE TABLE MisFrequency (
+  MisEnable smallint,
+  WeekOfDay smallint,
+  GLPL smallint,
+  GLPLFreq smallint,
+  GLPLExportDate datetime,
+  Saving smallint,
+  SavingFreq smallint,
+  SavingExportDate datetime,
+  Currents smallint,
+  CurrentFreq smallint,
+  CurrentExportDate datetime,
+  Advances smallint,
+  AdvancesFreq smallint,
+  AdvancesExportDate datetime,
+  Loan smallint,
+  LoanFreq smallint,
+  LoanExportDate datetime,
+  Deposit smallint,
+  DepositFreq smallint,
+  DepositExportDate datetime,
+  Transactions int,
+  TransactionsFreq int,
+  TransactionsExportDate datetime,
+  Opr int,
+  EntryTime datetime,
+  EntryNode int
+)
+GO

@@ -11,3 +11,34 @@ CREATE TABLE StaffSalary (
 GO
 IF OBJECT_ID('AccCheck') IS NULL CREATE TABLE AccCheck (OriginalAccNo varchar(30) NOT NULL PRIMARY KEY, NewAccNo varchar(30))
 GO
+
+-- Staff of other banks with their limits, and the earlier versions (bOtherBankEmpMaster).
+CREATE TABLE OtherBankEmpMaster (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  EmpCode varchar(20) NOT NULL,
+  EmpName varchar(100),
+  Branch varchar(100),
+  Designation varchar(100),
+  Limit money,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Acno, EmpCode)
+)
+GO
+CREATE TABLE OtherBankEmpMasterHistory (
+  BranchCode int,
+  Acno numeric(18,0),
+  EmpCode varchar(20),
+  EmpName varchar(100),
+  Branch varchar(100),
+  Designation varchar(100),
+  Limit money,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint
+)
+GO

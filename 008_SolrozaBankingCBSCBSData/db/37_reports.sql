@@ -22,3 +22,46 @@ CREATE TABLE ReseachCodeAcMapping (
   PRIMARY KEY (AcNo)
 )
 GO
+-- Regulatory capital figure (dSocietyResolution keeps one Status 0 row; the exposure report reads it).
+CREATE TABLE RegulatoryCapital (
+  Amount money,
+  Status smallint,
+  Operator int,
+  EntryDate datetime
+)
+GO
+-- Premises securities as the exception report reads them.
+CREATE TABLE Premises_Security (
+  Acno numeric(18,0),
+  BranchCode int,
+  LimitNumber smallint,
+  StockEffectiveDate datetime
+)
+GO
+-- Post-office certificates and other securities held against a loan (clsVELTAZOReport).
+CREATE TABLE PostOfficeSecurity (
+  Acno numeric(18,0),
+  CertificateNo varchar(50),
+  PoName varchar(100),
+  AreaName varchar(100),
+  DepositAmount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  MaturityAmount money
+)
+GO
+CREATE TABLE NormalSecurity (
+  Acno numeric(18,0),
+  Amount money,
+  Description varchar(255),
+  Remarks varchar(255)
+)
+GO
+-- PL heads and their sub-heads for the society PL report.
+CREATE TABLE PLHeadMapping (
+  PLHeadAc numeric(18,0),
+  PLHeadName varchar(100),
+  PLSubHeadAc numeric(18,0),
+  PLSubHeadName varchar(100)
+)
+GO
