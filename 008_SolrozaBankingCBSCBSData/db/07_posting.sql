@@ -430,3 +430,46 @@ CREATE TABLE PassingReason (
   PRIMARY KEY (Code)
 )
 GO
+-- The day's passed vouchers as the passing summary lists them (dDailytransactions.PassingSummary picks a
+-- branch's rows that a user entered or passed); no code creates it.
+CREATE VIEW PassingSummary AS
+  SELECT d.Auto, d.Acno, a.Name, d.CrDr, t.Name AS TrnType, d.Amount, o.AlphaCode AS OPRALPHA,
+  s.AlphaCode AS SPRALPHA, d.BranchCode, d.Operator, d.Supervisor
+  FROM DailyTransactions d INNER JOIN Accounts a ON a.Acno = d.Acno
+  LEFT OUTER JOIN TransactionType t ON t.Code = d.Type
+  LEFT OUTER JOIN Users o ON o.Code = d.Operator
+  LEFT OUTER JOIN Users s ON s.Code = d.Supervisor
+  WHERE d.Authorised = 1 AND ISNULL(d.Status, 0) = 0
+GO
+-- What each supervisor passed, by node and in all (dDailytransactions.PassingSummaryNet): cash, clearing
+-- and transfer credits (CrDr 1-3) and debits (4-6).
+CREATE VIEW PassingSummary_Net AS
+  SELECT BranchCode, Supervisor, EntryNode,
+  SUM(CASE WHEN CrDr = 1 THEN Amount ELSE 0 END) AS CrCash,
+  SUM(CASE WHEN CrDr = 2 THEN Amount ELSE 0 END) AS CrClg,
+  SUM(CASE WHEN CrDr = 3 THEN Amount ELSE 0 END) AS CrTrans,
+  SUM(CASE WHEN CrDr < 4 THEN Amount ELSE 0 END) AS TotalCredit,
+  SUM(CASE WHEN CrDr = 4 THEN Amount ELSE 0 END) AS DrCash,
+  SUM(CASE WHEN CrDr = 5 THEN Amount ELSE 0 END) AS DrClg,
+  SUM(CASE WHEN CrDr = 6 THEN Amount ELSE 0 END) AS DrTrans,
+  SUM(CASE WHEN CrDr > 3 THEN Amount ELSE 0 END) AS TotalDebit,
+  SUM(Amount) AS Total
+  FROM DailyTransactions
+  WHERE Authorised = 1 AND ISNULL(Status, 0) = 0 AND CrDr BETWEEN 1 AND 6
+  GROUP BY BranchCode, Supervisor, EntryNode
+GO
+CREATE VIEW PassingSummaryUser_Net AS
+  SELECT BranchCode, Supervisor,
+  SUM(CASE WHEN CrDr = 1 THEN Amount ELSE 0 END) AS CrCash,
+  SUM(CASE WHEN CrDr = 2 THEN Amount ELSE 0 END) AS CrClg,
+  SUM(CASE WHEN CrDr = 3 THEN Amount ELSE 0 END) AS CrTrans,
+  SUM(CASE WHEN CrDr < 4 THEN Amount ELSE 0 END) AS TotalCredit,
+  SUM(CASE WHEN CrDr = 4 THEN Amount ELSE 0 END) AS DrCash,
+  SUM(CASE WHEN CrDr = 5 THEN Amount ELSE 0 END) AS DrClg,
+  SUM(CASE WHEN CrDr = 6 THEN Amount ELSE 0 END) AS DrTrans,
+  SUM(CASE WHEN CrDr > 3 THEN Amount ELSE 0 END) AS TotalDebit,
+  SUM(Amount) AS Total
+  FROM DailyTransactions
+  WHERE Authorised = 1 AND ISNULL(Status, 0) = 0 AND CrDr BETWEEN 1 AND 6
+  GROUP BY BranchCode, Supervisor
+GO

@@ -415,3 +415,57 @@ CREATE TABLE OfflineDailyAuto (
   PRIMARY KEY (Auto)
 )
 GO
+-- Day-end copies of the branch-wise special deposit report's work tables (dBranchDayEnd builds MWBReport,
+-- MWBReportSPL and MWDReportOver with SELECT INTO and ALTER, then inserts select * with TrnDate last,
+-- so each history holds its work table's columns in that order).
+CREATE TABLE MWBReportHistory (
+  BranchCode int,
+  TotalAc int,
+  AfaAccount int,
+  USDAc int,
+  OPBal money,
+  OpBalConv money,
+  DrAFA money,
+  CrAFA money,
+  AFATotalBal money,
+  AFAConvTotalBal money,
+  USDOPBal money,
+  DrUSD int,
+  CrUSD money,
+  USDTotalBal money,
+  TrnDate datetime
+)
+GO
+CREATE TABLE MWBReportSPLHistory (
+  BranchCode int,
+  TotalAc int,
+  AfaAccount int,
+  USDAc int,
+  OPBal money,
+  OpBalConv money,
+  DrAFA int,
+  CrAFA money,
+  AFATotalBal money,
+  AFAConvTotalBal money,
+  USDOPBal money,
+  DrUSD money,
+  CrUSD money,
+  USDTotalBal money,
+  TrnDate datetime
+)
+GO
+CREATE TABLE MWDReportOverHistory (
+  BranchCode int,
+  TotalAc int,
+  NewAc int,
+  OLDBal money,
+  TodayBal money,
+  DrCashTot int,
+  CrCashTot int,
+  DrTransferTot int,
+  CrTransferTot int,
+  DrTot int,
+  CrTot int,
+  TrnDate datetime
+)
+GO
