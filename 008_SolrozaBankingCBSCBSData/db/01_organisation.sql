@@ -556,6 +556,8 @@ CREATE TABLE Purpose (
   DisplayCode varchar(20),
   RegDescr varchar(100),
   RegDispCode varchar(20),
+  StartCode smallint,
+  EndCode smallint,
   PRIMARY KEY (Code)
 )
 GO
@@ -636,11 +638,14 @@ CREATE TABLE NRBCodeMst (
   PRIMARY KEY (ID)
 )
 GO
--- Rate and charge patterns by type (bPatternMaster; PLRRate/RepoRate take Type 2 patterns).
+-- Rate and charge patterns by type (bPatternMaster; PLRRate/RepoRate take Type 2 patterns); bStatistics
+-- keeps them too, under Descr and LangId.
 CREATE TABLE PatternMaster (
   Type smallint,
   Code smallint NOT NULL,
   Description varchar(100),
+  Descr varchar(100),
+  LangId varchar(10),
   PRIMARY KEY (Code)
 )
 GO
