@@ -336,3 +336,6 @@ CREATE TABLE PortalInfo (
   PRIMARY KEY (Code)
 )
 GO
+-- The menu reports read each menu's name from MenuList_Net itself (ClsReport1/2, ClsReportHO).
+ALTER TABLE MenuList_Net ADD FunctionName varchar(100)
+GO

@@ -1023,3 +1023,6 @@ CREATE TABLE NomineeWitness (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+-- Modes of operation are a statistics master too: the reports and bStatistics take them per language.
+ALTER TABLE OperationMode ADD LangId varchar(10)
+GO

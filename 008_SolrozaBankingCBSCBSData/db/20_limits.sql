@@ -298,6 +298,7 @@ GO
 CREATE TABLE PropertySecMast (
   SecurityId int,
   SecurityBaseCode smallint,
+  Name varchar(100),
   Add1 varchar(100),
   Add2 varchar(100),
   Add3 varchar(100)

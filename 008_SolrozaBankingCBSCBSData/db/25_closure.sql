@@ -217,3 +217,8 @@ CREATE TABLE MarkForAcClose (
   Status smallint
 )
 GO
+-- What bPendingCharges writes and the closure, day begin and reports read besides the pending amount.
+ALTER TABLE PendingCharges ADD BranchCode int, ChargesDate datetime, Amount money, CollectedAmount money,
+  CollectionDate datetime, TrnType smallint, Operator int, Supervisor int, CollectOperator int,
+  CollectSupervisor int, EntryNode int
+GO

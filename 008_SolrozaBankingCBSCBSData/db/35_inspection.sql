@@ -168,3 +168,6 @@ CREATE TABLE PRTDetails (
   PRIMARY KEY (Code)
 )
 GO
+-- The request's working date (dCMSRequestMapping lists requests by it as ReqRecDate).
+ALTER TABLE RequestQueue ADD WorkingDate datetime
+GO
