@@ -67,6 +67,27 @@ Public Class InterestJobTests
         Next
     End Sub
 
+    ' A prime lending rate (bPLRRate) under a new PLR pattern (type 2, bPatternMaster) is entered and
+    ' waits for authorisation (Authorised 0), not yet in force in the period it covers (bPLRRate closes
+    ' every new rate on its fixed end date, 31-Dec-2025, so the rate starts before it).
+    <Fact>
+    Public Sub PrimeLendingRateWaitsForAuthorisation()
+        Client.Run(AddressOf PrimeLendingRateScenario)
+    End Sub
+
+    Private Shared Sub PrimeLendingRateScenario()
+        Dim pattern As New bPatternMaster With {.PatternType = 2, .Description = "J18 PLR"}
+        Assert.True(pattern.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim code As Short = CShort(Rows("select max(code) from patternmaster where type = 2").Rows(0)(0))
+        Dim plr As New bPLRRate With {.PLRNo = code, .PLRRate = 9.5D, .MinPLRRate = 8D, .MaxPLRRate = 11D,
+            .StartingDate = #4/1/2025#, .Operator_Renamed = 1, .Authorised = 0}
+        Assert.True(plr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim waiting = New bPLRRate().GetListForAuthorisation(LoanJobTests.Br, 1).Select("plrno = " & code)
+        Assert.Single(waiting)
+        Assert.Equal(9.5D, CDec(waiting(0)("plrrate")))
+        Assert.Empty(New bPLRRate().GetCurrentValidPLRList(#6/30/2025#).Select("plrno = " & code))
+    End Sub
+
     ' The savings type's interest-paid head, set once.
     Private Shared Sub InterestPaidHead()
         OpenHead(PaidHead, "J18 INTEREST PAID", LoanJobTests.Br)
