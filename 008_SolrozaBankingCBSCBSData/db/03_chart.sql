@@ -1229,3 +1229,13 @@ CREATE TABLE MinBalanceAcTypeMapping (
   PRIMARY KEY (Auto)
 )
 GO
+-- GL heads grouped for the manager's report by code and bank indicator (DataCommon's report procedures);
+-- loaded before 25_closure.sql's guarded copy.
+IF OBJECT_ID('ManagerReportMapping') IS NULL
+CREATE TABLE ManagerReportMapping (
+  Code smallint,
+  BankInd smallint,
+  BranchCode int,
+  AcNo numeric(18,0)
+)
+GO

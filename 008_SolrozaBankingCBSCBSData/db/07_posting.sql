@@ -473,3 +473,18 @@ CREATE VIEW PassingSummaryUser_Net AS
   WHERE Authorised = 1 AND ISNULL(Status, 0) = 0 AND CrDr BETWEEN 1 AND 6
   GROUP BY BranchCode, Supervisor
 GO
+-- Entries taken off line at a branch (dOffLineTransactions numbers Auto per branch and date; the
+-- pending totals count status and update status 0); loaded before 25_closure.sql's guarded copy.
+IF OBJECT_ID('OffLineTransactions') IS NULL
+CREATE TABLE OffLineTransactions (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Acno numeric(18,0),
+  CrDr smallint,
+  Amount money,
+  Status smallint,
+  UpdateStatus smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

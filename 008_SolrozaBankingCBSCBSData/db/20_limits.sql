@@ -320,3 +320,22 @@ CREATE TABLE RegionCreditLine (
   PRIMARY KEY (BankCrLineNo, RegionCode)
 )
 GO
+-- Quarterly stock/QIS statements due and received per account (bQISTransaction, saved by account,
+-- month and year); loaded before 25_closure.sql, whose guarded QISTransaction holds Acno alone.
+IF OBJECT_ID('QISTransaction') IS NULL
+CREATE TABLE QISTransaction (
+  Acno numeric(18,0) NOT NULL,
+  BranchCode int,
+  QISMth int NOT NULL,
+  QISYr int NOT NULL,
+  TrnDate datetime,
+  QISRecdDate datetime,
+  DueDate datetime,
+  Remarks varchar(255),
+  ActionTaken int,
+  Operator int,
+  Supervisor int,
+  Authorised int,
+  PRIMARY KEY (Acno, QISMth, QISYr)
+)
+GO
