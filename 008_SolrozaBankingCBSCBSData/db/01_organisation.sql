@@ -621,10 +621,11 @@ CREATE TABLE ProfitSharingMst (
   PRIMARY KEY (Code, LangId)
 )
 GO
--- Reject reasons (dStatistics reads them by Code alone, without a language).
+-- Reject reasons (dStatistics reads them by Code alone; bStatistics still writes LangId).
 CREATE TABLE RejectReasonMaster (
   Code smallint NOT NULL,
   Descr varchar(100),
+  LangId varchar(10),
   PRIMARY KEY (Code)
 )
 GO
