@@ -697,3 +697,181 @@ CREATE TABLE CurrWiseBranchDtl (
   ReceivedGLACNO numeric(18,0), PRIMARY KEY (BranchCode, CurrencyCode)
 )
 GO
+
+-- Statistics masters (bStatistics / dStatistics.TableName): one row per code and language; bStatistics
+-- numbers Code and writes Descr and LangId, saved through UpdateDataTable.
+-- Loan purposes (AccountCodes.Purpose); bStatistics writes no LangId for it, so Code alone is the key.
+CREATE TABLE Purpose (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10),
+  DisplayCode varchar(20),
+  RegDescr varchar(100),
+  RegDispCode varchar(20),
+  StartCode smallint,
+  EndCode smallint,
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE Occupation (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Relations of nominees, guardians and joint holders (bStatistics writes the two flags for it).
+CREATE TABLE Relation (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  RelationWithMinor smallint,
+  MultipleRelation smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Religion (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  ReligionCode smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE ReFinance (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE RiskFactor (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Referedby (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE RemarkTypes (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE ProfitSharingMst (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Reject reasons (dStatistics reads them by Code alone; bStatistics still writes LangId).
+CREATE TABLE RejectReasonMaster (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10),
+  PRIMARY KEY (Code)
+)
+GO
+-- NRB codes an account carries (Accounts.NrbCode = ID; dNRBCode numbers ID).
+CREATE TABLE NRBCodeMst (
+  ID smallint NOT NULL,
+  Code varchar(20),
+  Descr varchar(100),
+  LangId varchar(10),
+  NPR tinyint,
+  PRIMARY KEY (ID)
+)
+GO
+-- Rate and charge patterns by type (bPatternMaster; PLRRate/RepoRate take Type 2 patterns); bStatistics
+-- keeps them too, under Descr and LangId.
+CREATE TABLE PatternMaster (
+  Type smallint,
+  Code smallint NOT NULL,
+  Description varchar(100),
+  Descr varchar(100),
+  LangId varchar(10),
+  PRIMARY KEY (Code)
+)
+GO
+-- Organisations (bOrganizationMaster numbers Code).
+CREATE TABLE OrganizationMaster (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Process locks (dBankParameters locks a branch's operation, dProcessLock lists and releases them);
+-- ProcessLockAuto hands out their numbers through its identity.
+CREATE TABLE ProcessLock (
+  Auto bigint NOT NULL,
+  BranchCode int,
+  LockDate datetime,
+  OperationCode int,
+  OperationDesc varchar(200),
+  LockType smallint,
+  LockTime datetime,
+  LockedBy int,
+  Status smallint,
+  UnlockTime datetime,
+  UnlockType smallint,
+  UnlockBy int,
+  UnlockReason varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE ProcessLockAuto (
+  Auto bigint IDENTITY(1,1) NOT NULL,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Messages shown to users (MsgMstData; a message may run over several rows of one MsgNo).
+CREATE TABLE MsgMst (
+  MsgNo smallint,
+  MsgDate datetime,
+  MsgTitle varchar(100),
+  MsgSubject varchar(500)
+)
+GO
+-- Hamlets of the land-development bank's area (dLDB), one row per code and language.
+CREATE TABLE Majhara (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  GramCode smallint,
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Products switched on per branch and their own day end/begin (bProductStatus).
+CREATE TABLE ProductStatus (
+  Code int NOT NULL,
+  BranchCode int NOT NULL,
+  Applicable smallint,
+  Dayend smallint,
+  DayendDate datetime,
+  DayEndNode int,
+  DayEndUserID varchar(20),
+  DayBegin smallint,
+  DayBeginDate datetime,
+  DayBeginUserID varchar(20),
+  PRIMARY KEY (Code, BranchCode)
+)
+GO
+-- Account closure triggers per account type and currency (bMarkAcCloseParameter).
+CREATE TABLE MarkAcCloseParameter (
+  AcType int NOT NULL,
+  Currency varchar(10) NOT NULL,
+  NoofInwardChqRtn int,
+  NoofOutwardChqRtn int,
+  MinimumBalNotMaitained int,
+  PRIMARY KEY (AcType, Currency)
+)
+GO

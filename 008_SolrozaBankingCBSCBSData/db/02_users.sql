@@ -258,3 +258,134 @@ CREATE TABLE DC_menulist_net (
   MenuLink varchar(255), MenuMsg varchar(255), FunctionName varchar(100), Progid int, PRIMARY KEY (Code)
 )
 GO
+
+-- Reasons given when a user rejects an entry (bRejectReasonTrn; numbered by the server).
+CREATE TABLE RejectReasonTrn (
+  ReasonAuto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  ProgId int,
+  DailyAuto int,
+  AcNo numeric(18,0),
+  CustNo int,
+  Opr int,
+  ReasonCode varchar(50),
+  Remarks varchar(255),
+  KeyField1 varchar(50),
+  KeyField2 varchar(50),
+  TerminalId int,
+  Status smallint,
+  PRIMARY KEY (ReasonAuto)
+)
+GO
+-- Menus of the report module with their names per language (dRM_menulist_net).
+CREATE TABLE RM_menulist_net (
+  Code int NOT NULL,
+  ParentCode int,
+  FunctionName varchar(100),
+  MenuLevel smallint,
+  IsTitle smallint,
+  MenuLink varchar(255),
+  MenuMsg varchar(255),
+  UserRights varchar(50),
+  TermRights varchar(50),
+  ProgID int,
+  AllowedByBank smallint,
+  AllowOtherBranchDefault smallint,
+  AllowOtherBranch smallint,
+  AllowOffLineDefault smallint,
+  AllowOffiline smallint,
+  LocationRights varchar(20),
+  MenuType smallint,
+  ReportServerRights varchar(50),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE RM_MenufunctionNames (
+  Code int NOT NULL,
+  LangId varchar(10) NOT NULL,
+  FunctionName varchar(100),
+  AlphaCode varchar(20),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Functions that ask for a password before they run, by sub code (bPasswordReqMaster, dCommon).
+CREATE TABLE PasswordReqMaster (
+  MenuGroup smallint,
+  Code int,
+  SubCode int NOT NULL,
+  FunctionName varchar(100),
+  FunctionOption varchar(100),
+  UserRights varchar(50),
+  TermRights varchar(50),
+  PRIMARY KEY (SubCode)
+)
+GO
+-- Earlier passwords of a user (dUsers checks the last ones on a change).
+CREATE TABLE PasswordHistory (
+  UserId varchar(20),
+  OldPassword varchar(100),
+  ChangeDate datetime
+)
+GO
+-- Password resets asked for and done (dUserForgetPassword; numbered by the server).
+CREATE TABLE PasswordResetDetail (
+  UAuto int IDENTITY(1,1) NOT NULL,
+  Code int,
+  AlphaCode varchar(20),
+  BranchCode int,
+  ToBranchCode int,
+  Status smallint,
+  EntryOperatorId int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryIpAddress varchar(50),
+  AuthoOperatorId int,
+  AuthoDate datetime,
+  AuthoNode int,
+  AuthoIpAddress varchar(50),
+  ResetOperatorId int,
+  ResetDate datetime,
+  ResetNode int,
+  ResetIpAddress varchar(50),
+  AcceptOpr int,
+  AcceptDate datetime,
+  TrfOpr int,
+  TrfSpr int,
+  TrfDate datetime,
+  UserCode int,
+  WorkingDate datetime,
+  PRIMARY KEY (UAuto)
+)
+GO
+-- Which reject reasons a program offers (dAuthorizationMast).
+CREATE TABLE RejectReasonMapping (
+  ProgId int NOT NULL,
+  Code smallint NOT NULL,
+  PRIMARY KEY (ProgId, Code)
+)
+GO
+-- Password resets done (dUsers.AddInPasswordResetHistory; numbered by the server).
+CREATE TABLE PasswordResetHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  UserAlpha varchar(20),
+  UserCode int,
+  ResetTime datetime,
+  WorkingDate datetime,
+  Operator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Portal applications a user may reach (dPortalInfo, numbered from 1001).
+CREATE TABLE PortalInfo (
+  Code int NOT NULL,
+  BranchDetail varchar(255),
+  Remark varchar(255),
+  Status int,
+  PRIMARY KEY (Code)
+)
+GO
+-- The menu reports read each menu's name from MenuList_Net itself (ClsReport1/2, ClsReportHO).
+ALTER TABLE MenuList_Net ADD FunctionName varchar(100)
+GO

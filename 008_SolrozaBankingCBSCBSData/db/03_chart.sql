@@ -1333,3 +1333,24 @@ CREATE TABLE AcCloseReason (
   PRIMARY KEY (Code, LangId)
 )
 GO
+
+-- Account types whose minimum balance is watched (bMinBalanceAcMapping).
+CREATE TABLE MinBalanceAcTypeMapping (
+  Auto int NOT NULL,
+  AcTypeCode int,
+  AcTypeName varchar(100),
+  CurrencyCode varchar(10),
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- GL heads grouped for the manager's report by code and bank indicator (DataCommon's report procedures);
+-- loaded before 25_closure.sql's guarded copy.
+IF OBJECT_ID('ManagerReportMapping') IS NULL
+CREATE TABLE ManagerReportMapping (
+  Code smallint,
+  BankInd smallint,
+  BranchCode int,
+  AcNo numeric(18,0)
+)
+GO

@@ -1193,3 +1193,32 @@ CREATE TABLE CAMSAccountMaster (
   AcNo numeric(18,0), CustomerNumber int
 )
 GO
+
+-- Partners of a customer firm (bCustomerPartners / dCustomerPartner, saved by PartnerNo).
+CREATE TABLE PartnerEntry (
+  PartnerNo int NOT NULL,
+  Branchcode int,
+  CustomerNo int,
+  Name varchar(100),
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  City varchar(50),
+  PinCode varchar(10),
+  Relation smallint,
+  BirthDate datetime,
+  Percentage decimal(9,4),
+  Status smallint,
+  PRIMARY KEY (PartnerNo)
+)
+GO
+-- Accounts of a customer marked retired (dCustomer), Status 1 once dealt with.
+CREATE TABLE RetireEmployeeAc (
+  CustNo int,
+  AcNo numeric(18,0),
+  DepositNumber int,
+  Status smallint,
+  Opr int,
+  EntryNode int
+)
+GO

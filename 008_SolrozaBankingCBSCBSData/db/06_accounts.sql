@@ -1249,3 +1249,42 @@ CREATE TABLE CHGAPPACWITHZEROBAL (
   ChargesApplyDate datetime, Opr smallint, EntryNode int, EntryDate datetime, PRIMARY KEY (Auto)
 )
 GO
+
+-- Photo and signature of a power-of-attorney holder (bPowerOfAttorneyPhotoSign).
+CREATE TABLE PowerOfAttorneyPhotoSign (
+  Auto int NOT NULL,
+  Branchcode int,
+  PowerOfAttorneyAuto int,
+  Photo image,
+  Sign image,
+  OldPhoto image,
+  OldSign image,
+  Opr int,
+  Spr int,
+  EntryDate datetime,
+  EntryNode int,
+  AuthoDate datetime,
+  AuthoNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Witnesses to a nomination (dNomineeWitness numbers Auto per branch).
+CREATE TABLE NomineeWitness (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0),
+  Name varchar(100),
+  Address1 varchar(100),
+  PhoneNo varchar(20),
+  CreatedOn datetime,
+  ModifiedOn datetime,
+  Flag smallint,
+  Status smallint,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO
+-- Modes of operation are a statistics master too: the reports and bStatistics take them per language.
+ALTER TABLE OperationMode ADD LangId varchar(10)
+GO

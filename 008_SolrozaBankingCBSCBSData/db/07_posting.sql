@@ -448,3 +448,91 @@ CREATE TABLE dabacsslog (
   UniqueID varchar(50), Status smallint, BranchCode int, TrnDate datetime, BatchId int, drauto int, crauto int
 )
 GO
+
+-- Voucher reject codes (dExceptionalProcedure names each by Description).
+CREATE TABLE RejectCode (
+  Code smallint NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Particulars of a voucher changed after entry (bParticularChangeLog).
+CREATE TABLE ParticularChangeLog (
+  Auto int NOT NULL,
+  TrnAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  Particulars varchar(255),
+  NewParticulars varchar(255),
+  EntryDateTime datetime,
+  EntryNode int,
+  EntryOperator int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Reasons a voucher went to a higher passing level (TrnPassingInd.ReasonCode).
+CREATE TABLE PassingReason (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- The day's passed vouchers as the passing summary lists them (dDailytransactions.PassingSummary picks a
+-- branch's rows that a user entered or passed); no code creates it.
+CREATE VIEW PassingSummary AS
+  SELECT d.Auto, d.Acno, a.Name, d.CrDr, t.Name AS TrnType, d.Amount, o.AlphaCode AS OPRALPHA,
+  s.AlphaCode AS SPRALPHA, d.BranchCode, d.Operator, d.Supervisor
+  FROM DailyTransactions d INNER JOIN Accounts a ON a.Acno = d.Acno
+  LEFT OUTER JOIN TransactionType t ON t.Code = d.Type
+  LEFT OUTER JOIN Users o ON o.Code = d.Operator
+  LEFT OUTER JOIN Users s ON s.Code = d.Supervisor
+  WHERE d.Authorised = 1 AND ISNULL(d.Status, 0) = 0
+GO
+-- What each supervisor passed, by node and in all (dDailytransactions.PassingSummaryNet): cash, clearing
+-- and transfer credits (CrDr 1-3) and debits (4-6).
+CREATE VIEW PassingSummary_Net AS
+  SELECT BranchCode, Supervisor, EntryNode,
+  SUM(CASE WHEN CrDr = 1 THEN Amount ELSE 0 END) AS CrCash,
+  SUM(CASE WHEN CrDr = 2 THEN Amount ELSE 0 END) AS CrClg,
+  SUM(CASE WHEN CrDr = 3 THEN Amount ELSE 0 END) AS CrTrans,
+  SUM(CASE WHEN CrDr < 4 THEN Amount ELSE 0 END) AS TotalCredit,
+  SUM(CASE WHEN CrDr = 4 THEN Amount ELSE 0 END) AS DrCash,
+  SUM(CASE WHEN CrDr = 5 THEN Amount ELSE 0 END) AS DrClg,
+  SUM(CASE WHEN CrDr = 6 THEN Amount ELSE 0 END) AS DrTrans,
+  SUM(CASE WHEN CrDr > 3 THEN Amount ELSE 0 END) AS TotalDebit,
+  SUM(Amount) AS Total
+  FROM DailyTransactions
+  WHERE Authorised = 1 AND ISNULL(Status, 0) = 0 AND CrDr BETWEEN 1 AND 6
+  GROUP BY BranchCode, Supervisor, EntryNode
+GO
+CREATE VIEW PassingSummaryUser_Net AS
+  SELECT BranchCode, Supervisor,
+  SUM(CASE WHEN CrDr = 1 THEN Amount ELSE 0 END) AS CrCash,
+  SUM(CASE WHEN CrDr = 2 THEN Amount ELSE 0 END) AS CrClg,
+  SUM(CASE WHEN CrDr = 3 THEN Amount ELSE 0 END) AS CrTrans,
+  SUM(CASE WHEN CrDr < 4 THEN Amount ELSE 0 END) AS TotalCredit,
+  SUM(CASE WHEN CrDr = 4 THEN Amount ELSE 0 END) AS DrCash,
+  SUM(CASE WHEN CrDr = 5 THEN Amount ELSE 0 END) AS DrClg,
+  SUM(CASE WHEN CrDr = 6 THEN Amount ELSE 0 END) AS DrTrans,
+  SUM(CASE WHEN CrDr > 3 THEN Amount ELSE 0 END) AS TotalDebit,
+  SUM(Amount) AS Total
+  FROM DailyTransactions
+  WHERE Authorised = 1 AND ISNULL(Status, 0) = 0 AND CrDr BETWEEN 1 AND 6
+  GROUP BY BranchCode, Supervisor
+GO
+-- Entries taken off line at a branch (dOffLineTransactions numbers Auto per branch and date; the
+-- pending totals count status and update status 0); loaded before 25_closure.sql's guarded copy.
+IF OBJECT_ID('OffLineTransactions') IS NULL
+CREATE TABLE OffLineTransactions (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Acno numeric(18,0),
+  CrDr smallint,
+  Amount money,
+  Status smallint,
+  UpdateStatus smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

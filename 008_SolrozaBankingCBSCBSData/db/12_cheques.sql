@@ -242,3 +242,40 @@ CREATE TABLE ChqDetails (
   BranchName varchar(100), City varchar(50), OccType smallint, PRIMARY KEY (Auto)
 )
 GO
+
+-- MICR transaction codes and their cheque series (bMICRTransactionCode); the last cheque number per branch.
+CREATE TABLE MICRTransactionCode (
+  TrnCode smallint NOT NULL,
+  Description varchar(100),
+  InwdClgByServiceBr smallint,
+  BaseType varchar(20),
+  LastChequeNumber int,
+  Series varchar(20),
+  PRIMARY KEY (TrnCode)
+)
+GO
+CREATE TABLE MICRTransactionCodeBr (
+  BranchCode int NOT NULL,
+  TrnCode smallint NOT NULL,
+  LastChequeNumber int,
+  PRIMARY KEY (BranchCode, TrnCode)
+)
+GO
+-- Cheque books returned from branches (bReturnInwardChqTrn).
+CREATE TABLE ReturnInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  Pages smallint,
+  StartNo int,
+  NoofBooks int,
+  RcdOperator int,
+  RcdEntryDate datetime,
+  RcdSupervisor int,
+  RcdAuthoDate datetime,
+  RcdAuthorised smallint,
+  Status smallint,
+  Despatch smallint,
+  DespatchAutho smallint,
+  PRIMARY KEY (Auto)
+)
+GO

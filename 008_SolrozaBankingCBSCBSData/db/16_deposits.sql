@@ -128,3 +128,30 @@ CREATE TABLE DepositRenewList (
   InterestPaid money, ReceiptNumber varchar(50)
 )
 GO
+
+-- Monthly contributions of a pension-linked deposit (bFdInterest reads bonus rate and withdrawals per month).
+CREATE TABLE PELContribution (
+  Acno numeric(18,0),
+  PeriodYear int,
+  PeriodMonth smallint,
+  InstDate datetime,
+  BonusRate decimal(9,4),
+  NoofWith int
+)
+GO
+-- Minor JPS deposits turned to PEL on majority or excess withdrawal (dDayBegin.ConvertJPSToPEL inserts by
+-- position after the server-numbered Auto; authorised through dAuthorisation).
+CREATE TABLE MHCJPSToPEL (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  JPSAcNo numeric(18,0),
+  PELAcNo numeric(18,0),
+  JPSBalance money,
+  Reason smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -449,3 +449,88 @@ CREATE TABLE CustomerSecurityData (
   Caption varchar(100), ValueV varchar(255), ValueN money, ValueD datetime, Status smallint, SecurityType smallint, PRIMARY KEY (CustNo, SecurityCrLineNo, SerialNumber, FieldNumber)
 )
 GO
+
+-- Rating revisions of a borrower's rate and limit (bRATINGREVISION, numbered by Code).
+CREATE TABLE RatingRevision (
+  Code int NOT NULL,
+  CBSAcNo numeric(18,0),
+  ApprovalDate datetime,
+  OldRate decimal(9,4),
+  NewRate decimal(9,4),
+  OldLimit money,
+  NewLimit money,
+  OldGrade smallint,
+  NewGrade smallint,
+  ApplyDate datetime,
+  Opr int,
+  Spr int,
+  NodeId int,
+  Status smallint,
+  Authorised smallint,
+  AuthoNode int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Premises taken as security for a limit (society and loan reports).
+CREATE TABLE PremisesSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  PremisesType smallint,
+  Area varchar(100),
+  SecurityValue money,
+  ProNoteNo varchar(50),
+  TotalValue money,
+  MarketValue money,
+  TaxRecDt datetime,
+  TaxPaidUpto datetime,
+  TaxFrom datetime,
+  TaxAmount money,
+  Status smallint
+)
+GO
+-- Property details of a security (clsReport3 joins them to SecurityMaster).
+CREATE TABLE PropertySecMast (
+  SecurityId int,
+  SecurityBaseCode smallint,
+  Name varchar(100),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100)
+)
+GO
+-- Credit line of a region under a bank credit line (bRegionCreditLine).
+CREATE TABLE RegionCreditLine (
+  BankCrLineNo int NOT NULL,
+  RegionCode int NOT NULL,
+  BranchCode int,
+  Amount money,
+  UsedAmount money,
+  Status smallint,
+  Authorised smallint,
+  Operator int,
+  Supervisor int,
+  Remarks varchar(255),
+  EntryDatetime datetime,
+  PRIMARY KEY (BankCrLineNo, RegionCode)
+)
+GO
+-- Quarterly stock/QIS statements due and received per account (bQISTransaction, saved by account,
+-- month and year); loaded before 25_closure.sql, whose guarded QISTransaction holds Acno alone.
+IF OBJECT_ID('QISTransaction') IS NULL
+CREATE TABLE QISTransaction (
+  Acno numeric(18,0) NOT NULL,
+  BranchCode int,
+  QISMth int NOT NULL,
+  QISYr int NOT NULL,
+  TrnDate datetime,
+  QISRecdDate datetime,
+  DueDate datetime,
+  Remarks varchar(255),
+  ActionTaken int,
+  Operator int,
+  Supervisor int,
+  Authorised int,
+  PRIMARY KEY (Acno, QISMth, QISYr)
+)
+GO

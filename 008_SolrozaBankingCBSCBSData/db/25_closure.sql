@@ -210,3 +210,22 @@ CREATE TABLE DocumentNotRecvLog (
   DocumentCode int, EntryDate datetime, Reason varchar(100), PRIMARY KEY (Auto)
 )
 GO
+
+-- Post-dated cheques per account as the account-type transfer moves them (bAcTypeTransfer).
+CREATE TABLE PDC (
+  Acno numeric(18,0),
+  BranchCode int
+)
+GO
+-- Accounts marked for closure by dAcClosing (returns or low balance), Status 0 until closed.
+CREATE TABLE MarkForAcClose (
+  Acno numeric(18,0),
+  TrnDate datetime,
+  Status smallint
+)
+GO
+-- What bPendingCharges writes and the closure, day begin and reports read besides the pending amount.
+ALTER TABLE PendingCharges ADD BranchCode int, ChargesDate datetime, Amount money, CollectedAmount money,
+  CollectionDate datetime, TrnType smallint, Operator int, Supervisor int, CollectOperator int,
+  CollectSupervisor int, EntryNode int
+GO

@@ -451,3 +451,133 @@ CREATE TABLE cbstbaactype (
   BranchCode int, TbaCode int, Scheme smallint, BaseType smallint, AcType smallint
 )
 GO
+
+-- Vouchers taken while the bank was in day-end mode (DataCommon's offline posting numbers them through
+-- OfflineDailyAuto's identity); dDayBegin posts them into DailyTransactions and marks them updated.
+CREATE TABLE OfflineTrn (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Status smallint,
+  Type smallint,
+  CrDr smallint,
+  Amount money,
+  WorkingBalance money,
+  Particulars varchar(255),
+  AcType smallint,
+  LedgerNumber smallint,
+  ChequeNumber int,
+  ChequeAlpha varchar(10),
+  ChequeDate datetime,
+  PassingIndicator smallint,
+  LoanAdjIndicator smallint,
+  FriTransIndicator tinyint,
+  VoucherNumber int,
+  VoucherTakenFrom smallint,
+  VoucherType smallint,
+  ScrollID int,
+  TokenID varchar(40),
+  TDBatchNumber int,
+  CashierAuto int,
+  CashierOption tinyint,
+  AdviceFlag smallint,
+  DenominationFlag tinyint,
+  SystemGenerated tinyint,
+  CorrectionInd smallint,
+  CorrectionTime datetime,
+  CorrectionOperator int,
+  CorrectionAuthoriser int,
+  CorrectionNode smallint,
+  ValueDate datetime,
+  PrintedInPassBook tinyint,
+  EntryTime datetime,
+  EntryNode int,
+  AuthorisationTime datetime,
+  AuthorisationNode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  ChannelID smallint,
+  ChannelSubID smallint,
+  PrintAdvice tinyint,
+  PrintVoucher tinyint,
+  PrintReceipt tinyint,
+  PrintImmediate tinyint,
+  TransactionCode int,
+  RejectCode smallint,
+  ActualCharge money,
+  OffLineInd tinyint,
+  FundsTrf tinyint,
+  DeleteFlag tinyint,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(15,6),
+  CurrencyAmount money,
+  UpdateStatus smallint,
+  UpdateDate datetime,
+  UpdateUserID int,
+  DlyAuto int,
+  DlyTrnDate datetime,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
+CREATE TABLE OfflineDailyAuto (
+  Auto int IDENTITY(1,1) NOT NULL,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Day-end copies of the branch-wise special deposit report's work tables (dBranchDayEnd builds MWBReport,
+-- MWBReportSPL and MWDReportOver with SELECT INTO and ALTER, then inserts select * with TrnDate last,
+-- so each history holds its work table's columns in that order).
+CREATE TABLE MWBReportHistory (
+  BranchCode int,
+  TotalAc int,
+  AfaAccount int,
+  USDAc int,
+  OPBal money,
+  OpBalConv money,
+  DrAFA money,
+  CrAFA money,
+  AFATotalBal money,
+  AFAConvTotalBal money,
+  USDOPBal money,
+  DrUSD int,
+  CrUSD money,
+  USDTotalBal money,
+  TrnDate datetime
+)
+GO
+CREATE TABLE MWBReportSPLHistory (
+  BranchCode int,
+  TotalAc int,
+  AfaAccount int,
+  USDAc int,
+  OPBal money,
+  OpBalConv money,
+  DrAFA int,
+  CrAFA money,
+  AFATotalBal money,
+  AFAConvTotalBal money,
+  USDOPBal money,
+  DrUSD money,
+  CrUSD money,
+  USDTotalBal money,
+  TrnDate datetime
+)
+GO
+CREATE TABLE MWDReportOverHistory (
+  BranchCode int,
+  TotalAc int,
+  NewAc int,
+  OLDBal money,
+  TodayBal money,
+  DrCashTot int,
+  CrCashTot int,
+  DrTransferTot int,
+  CrTransferTot int,
+  DrTot int,
+  CrTot int,
+  TrnDate datetime
+)
+GO

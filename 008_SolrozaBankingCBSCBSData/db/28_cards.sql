@@ -572,3 +572,85 @@ CREATE TABLE CustAlertActivationDetails (
   NetBankingActDate datetime, PRIMARY KEY (AutoNo)
 )
 GO
+
+-- Card BIN series and their settlement accounts (dMasters, saved by BIN series).
+CREATE TABLE MasterCardAccounts (
+  BinSeries varchar(8) NOT NULL,
+  CurrencyCode varchar(10),
+  AccountCode numeric(18,0),
+  ProductName varchar(100),
+  CardType smallint,
+  PRIMARY KEY (BinSeries)
+)
+GO
+-- Mobile banking users by customer (bMBUserMaster).
+CREATE TABLE MBUserMaster (
+  CustID int NOT NULL,
+  Pin varchar(100),
+  IsPinGenerated smallint,
+  IsPinPrinted smallint,
+  NoofTimesPinPrinted smallint,
+  NoofTimesPinChanged smallint,
+  Status smallint,
+  Authorised smallint,
+  PinGeneratedOpr int,
+  PinGeneratedDateTime datetime,
+  PinPrintedOpr int,
+  PinPrintedDateTime datetime,
+  PinChangeDateTime datetime,
+  GroupTrfAllow smallint,
+  ThirdPartyTrfAllow smallint,
+  UtilityPayAllow smallint,
+  PRIMARY KEY (CustID)
+)
+GO
+-- SMS banking requests and replies (bMobileLog, numbered by Auto).
+CREATE TABLE MobileLog (
+  Auto int NOT NULL,
+  StartDate datetime,
+  AcNo numeric(18,0),
+  MobileNo varchar(20),
+  SMSRec varchar(500),
+  SMSSend varchar(500),
+  EndDate datetime,
+  Status smallint,
+  Balance money,
+  ProviderID smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Which messages of an SMS request went to which customer account (dMobileLog).
+CREATE TABLE MobileLogDetails (
+  AutoNo int NOT NULL,
+  MobileLogAuto int,
+  CustNo int,
+  AcNo numeric(18,0),
+  MobileNo varchar(20),
+  SentStatus smallint,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Mobile banking registrations by mobile number (bMobile).
+CREATE TABLE MBMaster (
+  MobileNo varchar(20) NOT NULL,
+  PrimaryAcNo numeric(18,0),
+  SecondaryAcNo1 numeric(18,0),
+  SecondaryAcNo2 numeric(18,0),
+  SecondaryAcNo3 numeric(18,0),
+  SecondaryAcNo4 numeric(18,0),
+  SecondaryAcNo5 numeric(18,0),
+  ActivationDate datetime,
+  ActivationRemarks varchar(255),
+  DeActivationDate datetime,
+  DeActivationRemarks varchar(255),
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  EntryTime datetime,
+  EntryNode int,
+  AuthorisationTime datetime,
+  AuthorisationNode int,
+  PRIMARY KEY (MobileNo)
+)
+GO

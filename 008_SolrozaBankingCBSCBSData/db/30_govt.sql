@@ -226,3 +226,101 @@ CREATE TABLE BillCollection (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Tax patterns for other payments (bOthPayTaxPattern).
+CREATE TABLE OthPayTaxPattern (
+  Auto int NOT NULL,
+  PatternNo varchar(20),
+  STaxPatternNo varchar(20),
+  EffectiveFrom datetime,
+  EffectiveTo datetime,
+  PatternDesc varchar(100),
+  Limit money,
+  Rate decimal(9,4),
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsAuthorised smallint,
+  EntryNode int,
+  AuthoriseNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- GL/PL heads open to other payments and their tax patterns (bOthPayGLPLMaster).
+CREATE TABLE OthPayGLPLMaster (
+  GLPLAcNo numeric(18,0) NOT NULL,
+  IsTaxApplicable smallint,
+  TaxPatternNo varchar(20),
+  IsSTaxApplicable smallint,
+  STaxPatternNo varchar(20),
+  Clause varchar(50),
+  CertificateNo varchar(50),
+  ReturnFormNo varchar(50),
+  AcNoForCredit numeric(18,0),
+  TDSRate decimal(9,4),
+  EntryDate datetime,
+  Operator int,
+  EntryNode int,
+  IsAuthorised smallint,
+  Supervisor int,
+  AuthoriseNode int,
+  Status int,
+  PRIMARY KEY (GLPLAcNo)
+)
+GO
+-- OLTAS direct-tax challans (bOLTASTransactions) and the minor heads they name (dMinorHead).
+CREATE TABLE OLTASTransactions (
+  Auto int NOT NULL,
+  BranchCode int,
+  TransNo int,
+  TransDate datetime,
+  BenfAcno numeric(18,0),
+  PartyName varchar(100),
+  AssessmentYear int,
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  Address4 varchar(100),
+  Address5 varchar(100),
+  State smallint,
+  PinCode int,
+  MinorHead smallint,
+  PayNature varchar(50),
+  BaseTax money,
+  SurCharge money,
+  PayCode1 varchar(20),
+  PayCode2 varchar(20),
+  PayCode3 varchar(20),
+  Amount1 money,
+  Amount2 money,
+  Amount3 money,
+  BranchScrollId varchar(50),
+  Authorised smallint,
+  Status smallint,
+  Operator int,
+  Supervisor int,
+  EntryNode smallint,
+  AuthorisationNode smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE MinorHead (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Account mobile recharges are paid from, per currency (bMobileRechargePara).
+CREATE TABLE MobileRechargePara (
+  CurrencyCode varchar(10) NOT NULL,
+  AcNo numeric(18,0),
+  PRIMARY KEY (CurrencyCode)
+)
+GO
+-- Receipt accounting codes of government challans (dGovtChallanMaster).
+CREATE TABLE RACodeMaster (
+  FullRaCode varchar(50),
+  Description varchar(255),
+  Subhead int
+)
+GO

@@ -361,3 +361,67 @@ CREATE TABLE ClientType (
   Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
 )
 GO
+
+-- Mutual fund schemes under a fund (MFMaster code in SubType); the column is spelt Descriptioin in all the code's SQL.
+CREATE TABLE MFScheme (
+  Code int NOT NULL,
+  Descriptioin varchar(100),
+  SubType int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Portfolio management clients (bPMMaster, numbered by Auto).
+CREATE TABLE PMMaster (
+  Auto int NOT NULL,
+  PMID bigint,
+  CustNo int,
+  AcNo numeric(18,0),
+  DPID varchar(20),
+  ClientID bigint,
+  RegistrationDate datetime,
+  Amount money,
+  Utilised money,
+  ReturnOpt smallint,
+  InvestmentOpt smallint,
+  AssignTo int,
+  EntryDate datetime,
+  LastUtilisedDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Portfolio management orders per client and day (dPMTransaction, numbered by Auto).
+CREATE TABLE PMTransaction (
+  Auto int NOT NULL,
+  SrNo int,
+  TrnDate datetime,
+  PMID bigint,
+  Type int,
+  SubType varchar(20),
+  Suggested money,
+  Approved money,
+  Sell money,
+  MinPrice money,
+  MaxPrice money,
+  ExecutionAmount money,
+  NoofUnits decimal(18,4),
+  PurchaseAuto bigint,
+  EntryDate datetime,
+  LastUpdatedDate datetime,
+  ExecutionDate datetime,
+  Executed smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Bullion types portfolio orders name under Type 4.
+CREATE TABLE MFBullionTypes (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

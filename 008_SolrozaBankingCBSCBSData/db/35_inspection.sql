@@ -82,3 +82,150 @@ CREATE TABLE Couriertype (
   Code int NOT NULL, LangId varchar(10) NOT NULL, Descr varchar(100), PRIMARY KEY (Code, LangId)
 )
 GO
+
+-- Post-dated cheques taken from a borrower (bPDCTransaction) and the cheques of each (bPDCTransactionDet).
+CREATE TABLE PDCTransaction (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  BranchCode int,
+  TrnDate datetime,
+  TotalAmount money,
+  NoOfCheques int,
+  CollAgentCode int,
+  TrnType smallint,
+  ClgType smallint,
+  BankCode int,
+  ClgBranch int,
+  DrawerName varchar(100),
+  Remarks varchar(255),
+  Status smallint,
+  Opr int,
+  Spr int,
+  EntryNode int,
+  EntryTime datetime,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE PDCTransactionDet (
+  PDCAuto int NOT NULL,
+  SrNo int NOT NULL,
+  ChequeNo int,
+  ChequeDate datetime,
+  Amount money,
+  Particulars varchar(255),
+  Status smallint,
+  Reason varchar(255),
+  CorrDate datetime,
+  ReturnOpr int,
+  ReturnSpr int,
+  PRIMARY KEY (PDCAuto, SrNo)
+)
+GO
+-- Inspection questions and the questions asked per branch grade (bQuestionMaster, bQuestionMapping).
+CREATE TABLE QuestionMaster (
+  Code int NOT NULL,
+  Descr varchar(255),
+  QuesType smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  Nature smallint,
+  Template varchar(255),
+  PeriodInDays smallint,
+  DaysDescr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE QuestionMapping (
+  Auto int NOT NULL,
+  BrGrade smallint,
+  Ques1 smallint,
+  Ques2 smallint,
+  Ques3 smallint,
+  Ques4 smallint,
+  Ques5 smallint,
+  Ques6 smallint,
+  Ques7 smallint,
+  Ques8 smallint,
+  Ques9 smallint,
+  Ques10 smallint,
+  Ques11 smallint,
+  Ques12 smallint,
+  Ques13 smallint,
+  Ques14 smallint,
+  Ques15 smallint,
+  Ques16 smallint,
+  Ques17 smallint,
+  Ques18 smallint,
+  Ques19 smallint,
+  Ques20 smallint,
+  Ques21 smallint,
+  Ques22 smallint,
+  Ques23 smallint,
+  Ques24 smallint,
+  Ques25 smallint,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Letters returned by the post (bReturnedPost).
+CREATE TABLE ReturnedPost (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  PostDate datetime,
+  ReturnedDate datetime,
+  ReturnReason varchar(255),
+  ReturnEntryOpr int,
+  ReturnEntrySpr int,
+  ReturnAuthorised smallint,
+  ReturnAuthoDate datetime,
+  Status smallint,
+  ReversalRemarks varchar(255),
+  ReverseEntryOpr int,
+  ReverseEntrySpr int,
+  ReverseEntryDate datetime,
+  ReverseAuthoDate datetime,
+  ReverseAuthorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Advice letters and certificates (PRT) and when they print (bPrtDetails).
+CREATE TABLE PRTDetails (
+  Code int NOT NULL,
+  PrtType smallint,
+  PrtName varchar(100),
+  Description varchar(255),
+  ForwardMonth smallint,
+  ForwardDays smallint,
+  BackStartMonth smallint,
+  BackStartDays smallint,
+  BackEndMonth smallint,
+  BackEndDays smallint,
+  BranchGrade smallint,
+  PrintWhen varchar(50),
+  SavingAc smallint,
+  CurrentAc smallint,
+  AdvanceAc smallint,
+  LoanAc smallint,
+  FixedAc smallint,
+  Locker smallint,
+  Obc smallint,
+  Ibc smallint,
+  Occ smallint,
+  Icc smallint,
+  BGLC smallint,
+  AmountStartRange money,
+  AmountEndRange money,
+  Remark varchar(255),
+  PRIMARY KEY (Code)
+)
+GO
+-- The request's working date (dCMSRequestMapping lists requests by it as ReqRecDate).
+ALTER TABLE RequestQueue ADD WorkingDate datetime
+GO

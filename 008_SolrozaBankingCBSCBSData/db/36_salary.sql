@@ -92,3 +92,34 @@ CREATE TABLE CMSCollAgentCityMap (
   CorrectionSpr int, UserDeptWiseAutho smallint, PRIMARY KEY (CollectionAgentCode, CityCode)
 )
 GO
+
+-- Staff of other banks with their limits, and the earlier versions (bOtherBankEmpMaster).
+CREATE TABLE OtherBankEmpMaster (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  EmpCode varchar(20) NOT NULL,
+  EmpName varchar(100),
+  Branch varchar(100),
+  Designation varchar(100),
+  Limit money,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Acno, EmpCode)
+)
+GO
+CREATE TABLE OtherBankEmpMasterHistory (
+  BranchCode int,
+  Acno numeric(18,0),
+  EmpCode varchar(20),
+  EmpName varchar(100),
+  Branch varchar(100),
+  Designation varchar(100),
+  Limit money,
+  Opr int,
+  Spr int,
+  Authorised smallint,
+  Status smallint
+)
+GO
