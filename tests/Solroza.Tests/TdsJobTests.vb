@@ -68,7 +68,7 @@ Public Class TdsJobTests
                 .Status = EnumClass.AccountStatusEnum.OpenAccount}
             Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Next
-        Dim last As Integer = CInt(Rows("select max(auto) from dailytransactions where branchcode = " & Br).Rows(0)(0))
+        Dim last As Integer = CInt(Rows("select isnull(max(auto), 0) from dailytransactions where branchcode = " & Br).Rows(0)(0))
         Dim run As New bFDProvision With {.IntDate = WorkingDate, .WorkingDate = WorkingDate, .PartyEffect = True, .Operator_Renamed = 1,
             .FromAcType = DepositType, .ToAcType = DepositType, .FromBranchCode = Br, .ToBranchCode = Br}
         run.CalculateInt()
