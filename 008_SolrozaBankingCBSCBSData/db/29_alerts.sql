@@ -83,3 +83,37 @@ CREATE TABLE SuspiciousCustomer (
   PRIMARY KEY (autoid)
 )
 GO
+-- Transactions marked suspicious (bSuspiciousCustomer.GenerateSuspiciousTransaction through
+-- bTrnSuspiciousDetails), one row a voucher: keyed by its date, branch and auto as dTrnSuspiciousDetails reads them.
+CREATE TABLE TrnSuspiciousDetails (
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  CrDrInd smallint,
+  Amount money,
+  SuspiciousCode smallint,
+  Status smallint,
+  IsExported tinyint,
+  ExportDate datetime,
+  MarkOpr int,
+  MarkNode int,
+  MarkTime datetime,
+  UnMarkOpr int,
+  UnMarkNode int,
+  UnMarkTime datetime,
+  Authorised smallint,
+  Supervisor int,
+  AuthoNode int,
+  isFromtrn smallint,
+  PRIMARY KEY (TrnDate, BranchCode, Auto)
+)
+GO
+-- Reasons a transaction is suspicious, one row per code and language (a statistics list of dStatistics).
+CREATE TABLE SuspiciousTypes (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO

@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' (branch 1 working on 14-Dec-2026): the alert type for large transfer credits with the addresses it
 ' goes to (entered once); two customers marked suspicious, listed for authorisation and passed, after
 ' which the customer master carries the mark, and an e-mail alert of the large credit goes to the
-' alert type's address (written, listed as pending, marked sent); the risk review amounts for one base
+' alert type's address (written, listed as pending, marked sent); a large credit to the first one's account
+' marked a suspicious transaction and listed against the account; the risk review amounts for one base
 ' type (entered once).
 Public Class AlertJobTests
 
@@ -33,6 +34,7 @@ Public Class AlertJobTests
 
         Dim amlMail As String = CStr(New bAlertMaster().GetList().Select("AlertType=" & TransferCreditAlert)(0)("eMailId"))
         Dim marks As New List(Of Integer)
+        Dim custs As New List(Of Integer)
         For Each name As String In {"RAVI KAPOOR", "SUNITA MEHRA"}
             Dim no As Integer = New dCustomer().GetNextCustomerNo()
             Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
@@ -44,6 +46,7 @@ Public Class AlertJobTests
             Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.False(mark.IsSuspiciousCustomer(no))
             marks.Add(mark.autoid)
+            custs.Add(no)
 
             ' The e-mail alert of the large credit to the alert type's address: an alert with no address
             ' is not written; with one it waits until it is marked sent.
