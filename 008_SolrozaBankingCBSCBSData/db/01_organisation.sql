@@ -545,3 +545,47 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
+-- Government schemes, a statistics list of dStatistics (one row per code and language); bank credit lines name ranges of them.
+CREATE TABLE Scheme (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Sectors, a statistics list of dStatistics (per code and language); StartCode/EndCode bound a sector's sub-sectors.
+CREATE TABLE Sector (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  StartCode smallint,
+  EndCode smallint,
+  MrtpCode smallint,
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Sub-sectors, a statistics list of dStatistics (per code and language); a sector's StartCode/EndCode bound them.
+CREATE TABLE SubSector (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Schedule types of inter-branch entries with their originating/responding sides (bScheduleTypeMst).
+CREATE TABLE ScheduleTypeMst (
+  Code int NOT NULL,
+  AlphaCode varchar(20),
+  Description varchar(255),
+  ORGDR smallint,
+  ORGCR smallint,
+  RESPDR smallint,
+  RESPCR smallint,
+  InstrumentType smallint,
+  Status smallint,
+  EntryDate datetime,
+  EntryOpr int,
+  EntryNode int,
+  PRIMARY KEY (Code)
+)
+GO

@@ -208,3 +208,54 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (1, 'EN-US', 'MASTERS', 'MST'),
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
+-- Users disabled after wrong passwords (dUsers.AddInUsersDisableHistory numbers AutoNo).
+CREATE TABLE UsersDisableHistory (
+  AutoNo int NOT NULL,
+  AlphaCode varchar(20),
+  NodeID int,
+  NodeAddress varchar(100),
+  EntryDate datetime,
+  EntryTime datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Queries logged with who ran them (dAccessLog writes it with or without Auto).
+CREATE TABLE SQLQueryLog (
+  Auto int,
+  TableName varchar(100),
+  Query varchar(4000),
+  WorkingDate datetime,
+  Entrytime datetime,
+  OpratorOne int,
+  OpratorTwo int,
+  EntryNode int,
+  ClientIP varchar(50),
+  MacAuto int,
+  AppServerName varchar(100),
+  RowsAffected int,
+  QueryType smallint
+)
+GO
+-- Users grouped for GL head rights (the lists of dGLPLHeadMapping and the posting checks join it by user code).
+CREATE TABLE UserGroupMapping (
+  code int,
+  GroupName varchar(100),
+  SubGroupName varchar(100)
+)
+GO
+-- Users transferred from one branch to another (bUserTransferMst; dUserTransferMst numbers Auto).
+CREATE TABLE UserTransferMst (
+  Auto int NOT NULL,
+  BranchCode int,
+  UserCode int NOT NULL,
+  AlphaCode varchar(20),
+  ToBranchCode int,
+  TrfOpr int,
+  TrfSpr int,
+  TrfDate datetime,
+  Status smallint,
+  AcceptOpr int,
+  AcceptDate datetime,
+  PRIMARY KEY (Auto, UserCode)
+)
+GO

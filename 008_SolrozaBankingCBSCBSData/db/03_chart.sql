@@ -1218,3 +1218,19 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (12, 3, 'OpeningBalance', 0, 'OpeningBalance', 'Balances', 1),
   (12, 4, 'ClosingBalance', 0, 'ClosingBalance', 'Balances', 1)
 GO
+-- Vouchers parked in suspense by a bulk upload (dCurrencyParameters.SaveSuspenseEntryDetails; the server numbers AutoNo).
+CREATE TABLE SuspenseEntryDetails (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  Trndate datetime,
+  TDBatchNumber int,
+  ScrollId int,
+  DailyAuto int,
+  AcNo numeric(18,0),
+  RefType smallint,
+  BulkUploadAuto int,
+  DepositNo smallint,
+  ImportDate datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -888,3 +888,29 @@ CREATE TABLE CustAdditionalInfo (
   TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
 )
 GO
+-- Thumb impressions of customers and account signatories (bThumbImpressions), numbered by Auto.
+CREATE TABLE ThumbImpressions (
+  Auto int NOT NULL,
+  BatchId int,
+  PrevBatchId int,
+  BranchCode int,
+  EntryType smallint,
+  CustNo int,
+  Acno numeric(18,0),
+  SignatoriesNo int,
+  UserID int,
+  Name varchar(100),
+  ThumbTextFIR text,
+  Operator int,
+  EntryTime datetime,
+  EntryNode int,
+  Authorised smallint,
+  Supervisor int,
+  AuthoNode int,
+  AuthorisedDateTime datetime,
+  Status smallint,
+  FINGERID int,
+  ThumbImage image,
+  PRIMARY KEY (Auto)
+)
+GO

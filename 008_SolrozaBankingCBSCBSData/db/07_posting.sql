@@ -400,3 +400,123 @@ CREATE TABLE OffLineLimits (
   Authorised smallint
 )
 GO
+-- Transfer batches read from an ASCII file (bTrnNormalAscii), keyed by branch, batch and serial.
+CREATE TABLE TrnNormalAscii (
+  BranchCode int NOT NULL,
+  BatchId int NOT NULL,
+  PrimaryAcno numeric(18,0),
+  BatchSrNo int NOT NULL,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  CrDr int,
+  Amount money,
+  ChequeNumber int,
+  Particulars varchar(255),
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthorisationNode int,
+  Status smallint,
+  InValid int,
+  ReturnReason int,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(9,4),
+  CurrencyAmount money,
+  PRIMARY KEY (BranchCode, BatchId, BatchSrNo)
+)
+GO
+-- Vouchers approved by an officer beyond a user's passing limit (dPassingLevel), one row a voucher.
+CREATE TABLE TrnApproval (
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  ScrollId int,
+  TDBatchNumber int,
+  TrnAmount money,
+  CurrencyCode varchar(10),
+  ApprovedOpr int,
+  ApprovedNode int,
+  Status smallint,
+  ApprovedDateTime datetime
+)
+GO
+-- Documents scanned against a voucher (dTrnDocuments numbers Auto), passed or rejected with it.
+CREATE TABLE TrnDocuments (
+  Auto int NOT NULL,
+  BranchCode int,
+  DailyAuto int,
+  TransactionDate datetime,
+  FileName varchar(255),
+  Description varchar(255),
+  EntryOpr int,
+  EntryDate datetime,
+  Status smallint,
+  Authorised smallint,
+  AuthoOpr int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  AuthoNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Photographs and identity documents of the person at a cash voucher (bTrnImages).
+CREATE TABLE TrnImages (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  personname varchar(100),
+  filename varchar(255),
+  trntime datetime,
+  BirthYear smallint,
+  NICNumber varchar(50),
+  PassportNo varchar(50),
+  RefAutoNo int,
+  NicFileName varchar(255),
+  PassportFileName varchar(255),
+  RecNo int,
+  DailyAuto int,
+  TransactionDate datetime,
+  Description varchar(255),
+  EntryOpr int,
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryNode int,
+  Status int,
+  Authorised int,
+  AuthoOpr int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  AuthoNode int,
+  Document image,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO
+-- Reward points worked out on an account's balance (bTrnPointDetails), numbered by Auto.
+CREATE TABLE TrnPointDetails (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  CalcDate datetime,
+  CrLineNo int,
+  NoOfUnits int,
+  Balance money,
+  Pointfactor int,
+  Status smallint,
+  AcType smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The purpose code and bank reference of a voucher (dTrnSpl.InsertUpdateTrnPurposeDetails).
+CREATE TABLE TrnPurposeDetails (
+  DailyAuto int,
+  TrnDate datetime,
+  TrnBranch int,
+  PurposeCode smallint,
+  BankRefNo numeric(18,0),
+  TDBatchNo int,
+  ScrollID int
+)
+GO

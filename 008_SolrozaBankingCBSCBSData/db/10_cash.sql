@@ -121,3 +121,35 @@ CREATE TABLE TrnCurrencyConversion (
   PRIMARY KEY (Auto, BranchCode)
 )
 GO
+-- A teller's cash limits (bTellerCashLimit), one row a user.
+CREATE TABLE TellerCashLimit (
+  UserCode int NOT NULL,
+  MinTellerLimit money,
+  MaxTellerLimit money,
+  ExtraApproveLimit money,
+  Status smallint,
+  PRIMARY KEY (UserCode)
+)
+GO
+-- Notes and coins of a cash voucher by token (bTrnCashDetails), keyed by auto, date and branch.
+CREATE TABLE Trncashdetails (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  CashierNumber smallint,
+  CashierID smallint,
+  TokenID varchar(20),
+  C1000 int,
+  C500 int,
+  C100 int,
+  C50 int,
+  C20 int,
+  C10 int,
+  C5 int,
+  C2 int,
+  C1 int,
+  Coins int,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO

@@ -287,3 +287,50 @@ CREATE TABLE TrnClgDetails (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+-- The several credits of one clearing cheque (bTrnClgMultipleCredit), keyed by the cheque's auto, date and branch and the credit.
+CREATE TABLE TrnClgMultipleCredit (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  CreditID smallint NOT NULL,
+  Acno numeric(18,0),
+  Amount money,
+  CreditAcno numeric(18,0),
+  CreditVoucherNature smallint,
+  CreditVoucherRefer varchar(50),
+  CreditSingleSlip smallint,
+  CreditDate datetime,
+  Particulars varchar(255),
+  ValueAuto int,
+  ValueDate datetime,
+  PRIMARY KEY (Auto, TrnDate, BranchCode, CreditID)
+)
+GO
+-- Clearing cheques read from an ASCII file (bTrnClearingAscii), keyed by branch, batch and serial.
+CREATE TABLE TrnClearingAscii (
+  BranchCode int NOT NULL,
+  BatchId int NOT NULL,
+  BatchSrNo int NOT NULL,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  ClgType smallint,
+  Amount money,
+  ChequeDate datetime,
+  ChequeNumber int,
+  ClgBankCode int,
+  ClgBranchCode int,
+  DrawerName varchar(100),
+  EntryNode smallint,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthorisationNode smallint,
+  Status smallint,
+  InValid smallint,
+  ReturnReason smallint,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(9,4),
+  CurrencyAmount money,
+  PRIMARY KEY (BranchCode, BatchId, BatchSrNo)
+)
+GO

@@ -470,3 +470,65 @@ CREATE TABLE RemitTransaction (
   PRIMARY KEY (BranchCode, BatchNo)
 )
 GO
+-- Pay orders issued in a batch out of cash received to a GL head (dTrnMultiplePayOrder), numbered by AutoNo.
+CREATE TABLE TrnMultiplePayOrders (
+  AutoNo int NOT NULL,
+  BatchAuto int,
+  DailyAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  POAcNo numeric(18,0),
+  Favouring varchar(100),
+  RemitterName varchar(100),
+  Amount money,
+  Commission money,
+  Exchange money,
+  SubTrcode varchar(10),
+  isforconstituentBank smallint,
+  remConstituentBankCode int,
+  remconstituentbranchcode int,
+  rembranchcode int,
+  DDPODailyAuto int,
+  Opr int,
+  EntryNode int,
+  Spr int,
+  AuthoNode int,
+  Status smallint,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Western Union money transfers paid or sent (bWesternUnionTrn), numbered by Auto.
+CREATE TABLE WesternUnionTrn (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  CrDr int,
+  Amount money,
+  Particulars varchar(255),
+  RefDailyAuto int,
+  RefCashierAuto int,
+  IWNO varchar(30),
+  OWNO varchar(30),
+  MCTNNO varchar(30),
+  RemmiterName varchar(100),
+  BenfName varchar(100),
+  Opr int,
+  Spr int,
+  Authorised int,
+  Status int,
+  VoucherBrCode int,
+  IDDocType varchar(50),
+  IDRefNo varchar(50),
+  IDProof smallint,
+  BenfCode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- File types and sizes allowed for upload per process (dFileUploadValidationControl inserts by position).
+CREATE TABLE ValidExtension (
+  ProcessType smallint,
+  Extension varchar(20),
+  Size int
+)
+GO

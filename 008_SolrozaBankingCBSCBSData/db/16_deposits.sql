@@ -110,3 +110,27 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
   (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
 GO
+-- Non-resident deposit details reported with a voucher (bTrnNRD), one row a voucher.
+CREATE TABLE TrnNRD (
+  Auto int,
+  DailyAuto int NOT NULL,
+  Acno numeric(18,0),
+  TrnDate datetime NOT NULL,
+  SchemeCode varchar(20),
+  NRDACtype varchar(20),
+  Category varchar(20),
+  MaturityCode varchar(20),
+  CountrySwiftCode varchar(10),
+  AcCurrencySwiftCode varchar(10),
+  RecordType varchar(10),
+  Amount money,
+  CurrencyCode varchar(10),
+  CurrencyAmount money,
+  CurrencyRate decimal(9,4),
+  Opr int,
+  Spr int,
+  Authorised tinyint,
+  Status tinyint,
+  PRIMARY KEY (TrnDate, DailyAuto)
+)
+GO

@@ -28,3 +28,24 @@ CREATE TABLE RateMaster (
   PRIMARY KEY (Acno, EffectiveDate)
 )
 GO
+-- Debit and penal interest applied to an account to be recovered (bIntApply inserts, bSimpleInterestMaster in clsSimpleInterestMaster.vb reads and saves).
+CREATE TABLE SimpleInterestMaster (
+  Auto int,
+  Acno numeric(18,0),
+  IntApplyDate datetime,
+  IntNature smallint,
+  Amount money,
+  EffDate datetime,
+  AmountRec money,
+  LastDtRec datetime,
+  ReveseAmount money,
+  ReveseDate datetime,
+  WaiveAmount money,
+  WaiveDate datetime,
+  NetAmount money,
+  Particular varchar(255),
+  Status smallint,
+  NpaDate datetime,
+  Npastatus int
+)
+GO

@@ -270,3 +270,114 @@ CREATE TABLE LoanPreCloser (
   Status smallint
 )
 GO
+-- The principal, interest, penal and charges a loan voucher recovers and leaves due (dDailytransactions.
+-- MakeEntryInTrnLoanDetails, bTrnLoanDetails), one row a voucher: keyed by date, voucher auto and branch.
+CREATE TABLE TrnLoanDetails (
+  TrnDate datetime NOT NULL,
+  DailyAuto int NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  Principle money,
+  RecPrinciple money,
+  RecInterest money,
+  RecPenal money,
+  RecCharges money,
+  DuePrinciple money,
+  DueInterest money,
+  DuePenal money,
+  DueCharges money,
+  DueSilentInterest money,
+  DueSilentPenal money,
+  DueSilentCharges money,
+  Status smallint,
+  LateIntDue money,
+  LateIntRec money,
+  InsuranceChg money,
+  AppraisalCharges money,
+  RiskFundAmount money,
+  PRIMARY KEY (TrnDate, DailyAuto, BranchCode)
+)
+GO
+-- Subsidy on a loan account under a subsidy scheme (bSubsidyDetails), with its forfeiture and inspection.
+CREATE TABLE SubsidyDetails (
+  AcNo numeric(18,0) NOT NULL,
+  BranchCode int,
+  SubsidyScheme smallint NOT NULL,
+  Amount money,
+  AmountCrInd smallint,
+  SubsidyAdjDate datetime,
+  RefDepositNo varchar(50),
+  InterestRate decimal(9,4),
+  InterestType smallint,
+  StartDate datetime,
+  DueDate datetime,
+  Remarks varchar(255),
+  Status smallint,
+  ReceiveAmount money,
+  Authorised smallint,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  EntryDate datetime,
+  CorrOpr int,
+  CorrSpr int,
+  CorrNode int,
+  CorrDate datetime,
+  ForFeightAmount money,
+  ForfeightDate datetime,
+  ForfeightRemarks varchar(255),
+  FFAuthorised smallint,
+  FFOperator int,
+  FFSupervisor int,
+  FFAuthoNode int,
+  FFEntryDate datetime,
+  InspectionDate datetime,
+  InspectionBy varchar(100),
+  InspectionRemarks varchar(255),
+  InspAuthorised smallint,
+  InspOpr int,
+  InspSpr int,
+  InspNode int,
+  InspDate datetime,
+  NonTDRefAcNo numeric(18,0),
+  PRIMARY KEY (AcNo, SubsidyScheme)
+)
+GO
+-- Subsidy schemes with their heads and rates (dSubsidyScheme numbers Code).
+CREATE TABLE SubsidySchemes (
+  Code smallint NOT NULL,
+  SchemeName varchar(100),
+  Nature varchar(10),
+  Percentage decimal(9,4),
+  MaxAmount money,
+  StartDate datetime,
+  EndDate datetime,
+  GLReceivable numeric(18,0),
+  GLContra numeric(18,0),
+  GLSuspense numeric(18,0),
+  RefAcType smallint,
+  FDIntRate decimal(9,4),
+  RatePattern int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Subsidy received against a loan account (bSubsidyRecDetails), keyed by account, branch and serial.
+CREATE TABLE SubsidyRecDetails (
+  AcNo numeric(18,0) NOT NULL,
+  BranchCode int NOT NULL,
+  SrNo int NOT NULL,
+  RecAmount money,
+  RecDate datetime,
+  EffectInAc smallint,
+  TDAcNo numeric(18,0),
+  TDDepNo smallint,
+  Authorised smallint,
+  Operator int,
+  Supervisor int,
+  NodeId int,
+  EntryDate datetime,
+  Status smallint,
+  AuthoNode int,
+  PRIMARY KEY (AcNo, BranchCode, SrNo)
+)
+GO

@@ -254,3 +254,218 @@ GO
 -- data whose code is a security nature).
 INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO
+-- Stock statements against a limit or a customer's security line (bStockTransaction), numbered by Auto.
+CREATE TABLE StockTransaction (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  BranchCode int,
+  SecurityCode smallint,
+  StockMth smallint,
+  StockYr int,
+  CustNo int,
+  DueDate datetime,
+  StockValue money,
+  StockDate datetime,
+  DPEffectiveDate datetime,
+  Remarks varchar(255),
+  Margin decimal(9,4),
+  DrawingPower money,
+  Operator int,
+  TrnDate datetime,
+  Supervisor int,
+  AuthoDate datetime,
+  Authorised smallint,
+  LimitNo smallint,
+  CustSecLineNo int,
+  AgainstCustSecLine smallint,
+  BookDebts money,
+  Creditors money,
+  BDMargin decimal(9,4),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Bids entered for a foreign currency auction (bTrnAuctionEntry), numbered by Auto.
+CREATE TABLE TrnAuctionEntry (
+  Auto int NOT NULL,
+  AuctionDate datetime,
+  AuctionNumber numeric(18,0),
+  LicenseNumber varchar(50),
+  BidFormNumber numeric(18,0),
+  Amount1 money,
+  Rate1 decimal(9,4),
+  Amount2 money,
+  Rate2 decimal(9,4),
+  Selected1 smallint,
+  Selected2 smallint,
+  SelectedAmount1 money,
+  SelectedAmount2 money,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status tinyint,
+  BranchCode int,
+  SettAmount1 money,
+  SettAmount2 money,
+  SettAuthorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Securities taken out of or put back into custody (bSecurityTrans), numbered by Auto.
+CREATE TABLE SecurityTrans (
+  Auto int NOT NULL,
+  BranchCode int,
+  SecurityId int,
+  TrnDate datetime,
+  TrnType smallint,
+  AcNo numeric(18,0),
+  Remarks varchar(255),
+  Opr smallint,
+  Spr smallint,
+  EntryTime datetime,
+  EntryNode smallint,
+  Authorised smallint,
+  AuthoNode smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Auctions of a defaulted loan's security with their cancellation and settlement (bSecurityAuctionMst), numbered by AutoNo.
+CREATE TABLE SecurityAuctionMst (
+  AutoNo int NOT NULL,
+  BranchCode int,
+  AuctionDate datetime,
+  AcNo numeric(18,0),
+  SecurityValue money,
+  LoanAmount money,
+  OutstandingBalance money,
+  EntryDate datetime,
+  EntryOpr int,
+  EntryNode int,
+  EntryTime datetime,
+  Authorised smallint,
+  Status smallint,
+  AuthoDate datetime,
+  AuthoOpr int,
+  AuthoNode int,
+  AuthoTime datetime,
+  CancelDate datetime,
+  CancelOpr int,
+  CancelNode int,
+  CancelTime datetime,
+  CancelRemarks varchar(255),
+  CancelAuthDate datetime,
+  CancelAuthOpr int,
+  CancelAuthNode int,
+  CancelAuthTime datetime,
+  SettleDate datetime,
+  SettleOpr int,
+  SettleNode int,
+  SettleTime datetime,
+  SettlementAmt money,
+  SettleAuthDate datetime,
+  SettleAuthOpr int,
+  SettleAuthNode int,
+  SettleAuthTime datetime,
+  DailyAuto int,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Earlier values of a security's data fields (bSecurityDataHistory), one row per field and correction.
+CREATE TABLE SecurityDataHistory (
+  BranchCode int,
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber smallint,
+  SecurityBaseCode smallint,
+  SecurityCode smallint,
+  FieldNumber smallint,
+  Caption varchar(100),
+  ValueV varchar(100),
+  ValueN money,
+  ValueD datetime,
+  Status smallint,
+  SecurityId int,
+  SecurityType smallint,
+  CorrectionID int,
+  CorrDate datetime
+)
+GO
+-- Earlier values of a security master's data fields (bSecurityMastDetHistory).
+CREATE TABLE SecurityMastDetHistory (
+  SecurityId int,
+  SecurityBaseCode smallint,
+  FieldNumber int,
+  SerialNumber int,
+  Caption varchar(100),
+  ValueV varchar(100),
+  ValueN money,
+  ValueD datetime,
+  Status smallint
+)
+GO
+-- Base types of securities (clean, gold, vehicle, ...) that security natures and account types name.
+CREATE TABLE SecurityBasetype (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Bids selected in a currency auction with their receipt and payment (bTrnSelectedBid), numbered by Auto.
+CREATE TABLE TrnSelectedBid (
+  Auto int NOT NULL,
+  AuctionDate datetime,
+  AuctionNumber numeric(18,0),
+  LicenseNumber varchar(50),
+  BidFormNumber numeric(18,0),
+  Amount money,
+  Rate decimal(9,4),
+  BranchCode int,
+  IsReceive int,
+  ReceiveNode int,
+  ReceiveOpr int,
+  ReceiveSpr int,
+  ReceiveDate datetime,
+  AuthoReceiveDate datetime,
+  AuthoReceiveNode int,
+  ReceiveDailyAuto int,
+  ReceiveCashierAuto int,
+  IsPayment int,
+  PaymentNode int,
+  PaymentOpr int,
+  PaymentSpr int,
+  PaymentDate datetime,
+  AuthoPaymentDate datetime,
+  AuthoPaymentNode int,
+  PaymentDailyAuto int,
+  PaymentCashierAuto int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Registrations of a charge on a security with the authority (bSecurityChgRegHistory), numbered by Auto.
+CREATE TABLE SecurityChgRegHistory (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  CustNo int,
+  SecurityCode smallint,
+  RegistrationDate datetime,
+  ReceiptRef varchar(50),
+  AuthorityNature varchar(100),
+  Operator int,
+  EntryDate datetime,
+  Supervisor int,
+  AuthoDate datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Items of a gold security with their weight (bSecuritySubDetails in clscoll.vb).
+CREATE TABLE SecuritySubDetails (
+  SecurityId int NOT NULL,
+  SrNo smallint NOT NULL,
+  ItemName varchar(100),
+  Weight decimal(18,4),
+  PRIMARY KEY (SecurityId, SrNo)
+)
+GO

@@ -219,3 +219,123 @@ CREATE TABLE STaxApplyLog (
   PRIMARY KEY (BranchCode, Auto)
 )
 GO
+-- Service tax raised on charges (bSTaxReceiveLog), keyed by branch and Auto.
+CREATE TABLE STaxReceiveLog (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  RefDate datetime,
+  RefNo int,
+  ModuleID smallint,
+  Rate decimal(9,4),
+  ExemptionRate decimal(9,4),
+  LedgerCode numeric(18,0),
+  SubLedgerCode varchar(50),
+  DetailTaxFlag smallint,
+  Amount money,
+  VoucherNo int,
+  IBITNo varchar(50),
+  ChargesType smallint,
+  Charges money,
+  PatternNo varchar(20),
+  BillAmount money,
+  ExemptionAmt money,
+  PLAcno numeric(18,0),
+  TerminalID smallint,
+  AuthoInd smallint,
+  SupUserID int,
+  SupRunDate datetime,
+  OprUserId int,
+  OprRunDate datetime,
+  TaxCode smallint,
+  PartyAcno numeric(18,0),
+  Status smallint,
+  RefTable smallint,
+  PLRefNo int,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO
+-- Charges recovered directly from an account (bTrnDirectChargesEntry), numbered by Auto.
+CREATE TABLE TrnDirectChargesEntry (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  DailyAuto int,
+  Amount money,
+  ChargesType int,
+  BranchCode int,
+  Status smallint,
+  TrnDate datetime,
+  RefChargesNo int,
+  staxPattern smallint,
+  staxType smallint,
+  StaxAmt money,
+  ActionCode smallint,
+  SubCode smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- VAT paid to the government (bTrnVATPayment), one row a voucher (date, voucher number, branch).
+CREATE TABLE TrnVATPayment (
+  BranchCode int NOT NULL,
+  DailyTrnNo int NOT NULL,
+  TrnDate datetime NOT NULL,
+  fromdate datetime,
+  todate datetime,
+  PartyName varchar(100),
+  SectionNo varchar(20),
+  Particulars varchar(255),
+  PaymentDate datetime,
+  PaymentBank varchar(100),
+  PaymentBranch varchar(100),
+  PaymentOpr int,
+  PaymentSup int,
+  PaymentRemarks varchar(255),
+  VATAmount money,
+  VATonAmount money,
+  PaymentMode smallint,
+  DailyAuto int,
+  VATPatternNo smallint,
+  Status int,
+  PRIMARY KEY (BranchCode, DailyTrnNo, TrnDate)
+)
+GO
+-- GL/PL heads that VAT applies to, with their pattern and the head VAT is credited to (bVATGLPLMaster).
+CREATE TABLE VATGLPLMaster (
+  GlPlAcNo numeric(18,0) NOT NULL,
+  IsTaxApplicable smallint,
+  vatPatternNo varchar(20),
+  Clause varchar(100),
+  AcNoForCredit numeric(18,0),
+  Operator int,
+  EntryNode int,
+  IsAuthorised smallint,
+  Supervisor int,
+  AuthoriseNode int,
+  Status int,
+  VATAppliedOnAmount money,
+  DRVatAmount money,
+  VATFromDate datetime,
+  VATToDate datetime,
+  TaxPatternNo varchar(20),
+  CertificateNo varchar(50),
+  ReturnFormNo varchar(50),
+  PRIMARY KEY (GlPlAcNo)
+)
+GO
+-- VAT rate patterns (bVATPattern), numbered by Auto.
+CREATE TABLE VATPattern (
+  Auto int NOT NULL,
+  PatternNo varchar(20),
+  EffectiveFrom datetime,
+  EffectiveTo datetime,
+  PatternDesc varchar(100),
+  Limit money,
+  Rate decimal(9,4),
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsAuthorised smallint,
+  EntryNode int,
+  AuthoriseNode int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -134,3 +134,15 @@ CREATE TABLE IncomeTax (
   PRIMARY KEY (Code)
 )
 GO
+-- A deposit's interest and TDS worked out ahead for a period (bTDSProjection in bInterestProjection.vb).
+CREATE TABLE TDSProjection (
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  FromDate datetime,
+  ToDate datetime,
+  Interest money,
+  TDSAmount money,
+  WithoutTDS smallint
+)
+GO

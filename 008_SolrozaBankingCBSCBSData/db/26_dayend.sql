@@ -339,3 +339,37 @@ CREATE TABLE YearEndDates (
   PRIMARY KEY (Auto)
 )
 GO
+-- Accounts whose statement falls due today (dBranchDayEnd.GetTodayStmtPrnAcs fills it, in this column order, from Accounts).
+CREATE TABLE TodayStmtPrnAcs (
+  custid int,
+  acno numeric(18,0),
+  status smallint
+)
+GO
+-- Balances taken over from the earlier system beside the balances here (bTBACBSBalance), for checking the migration.
+CREATE TABLE TBACBSBalance (
+  BranchCode int,
+  TrnDate datetime,
+  AcNo numeric(18,0),
+  AcType varchar(20),
+  Status smallint,
+  Scheme smallint,
+  DepositNumber smallint,
+  AcName varchar(100),
+  Balance money,
+  DueInterest money,
+  PaidInterest money,
+  TaxAmount money,
+  Ind7Interest money,
+  CBSACNo numeric(18,0),
+  CBSBalance money,
+  CBSAcName varchar(100),
+  CBSDueInterest money,
+  CBSPaidInterest money,
+  CBSTaxAmount money,
+  CBSInd7Interest money,
+  BaseType smallint,
+  CBSActype int,
+  CurrencyCode varchar(10)
+)
+GO

@@ -464,3 +464,29 @@ CREATE TABLE IBTrnLmtMaster (
   PRIMARY KEY (UserId, AcNo)
 )
 GO
+-- ATM/POS switch transactions audited against the vouchers (bTrnAudit), keyed by audit serial and message type.
+CREATE TABLE TrnAudit (
+  TrnDate datetime,
+  Auto int,
+  AuditSrNo numeric(18,0) NOT NULL,
+  Status int,
+  BusinessDate datetime,
+  OurAcType int,
+  OurAcNo numeric(18,0),
+  Acno varchar(35),
+  CrDr varchar(5),
+  Amount money,
+  Code int,
+  ChannelName varchar(50),
+  TerminalType varchar(20),
+  Descr varchar(255),
+  CardNo varchar(30),
+  ActionCode int,
+  MsgIDCode int NOT NULL,
+  TrnOption int,
+  RetrievalRefNo varchar(50),
+  CardTrnFileAuto int,
+  TrnMode smallint,
+  PRIMARY KEY (AuditSrNo, MsgIDCode)
+)
+GO

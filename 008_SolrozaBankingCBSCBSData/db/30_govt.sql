@@ -199,3 +199,54 @@ GO
 -- Service types have no screen of their own in the library: the one the utility job pays.
 INSERT INTO UtilServiceType (Code, Descr, LangId) VALUES (1, 'ELECTRICITY', 'en-US')
 GO
+-- Government receipts (taxes, challans) taken with a voucher (bTrnGovernment), keyed by auto, date and branch.
+CREATE TABLE TrnGovernment (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  Head smallint,
+  SubHead smallint,
+  PartyName varchar(100),
+  RefNo varchar(50),
+  RefDescr varchar(255),
+  TaxPeriodFrom datetime,
+  TaxPeriodTo datetime,
+  ChallanNo smallint,
+  Valid smallint,
+  PanNo varchar(20),
+  TANNo varchar(20),
+  RegNumber varchar(50),
+  Location varchar(100),
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
+-- Payments to parties with their TDS and service tax (bTrnOthPayment), one row a voucher (date, voucher number, branch).
+CREATE TABLE Trnothpayment (
+  BranchCode int NOT NULL,
+  DailyTrnNo int NOT NULL,
+  TrnDate datetime NOT NULL,
+  PaymentAmount money,
+  PartyName varchar(100),
+  PanNo varchar(20),
+  SectionNo varchar(20),
+  Particulars varchar(255),
+  PaymentDate datetime,
+  PaymentBank varchar(100),
+  PaymentBranch varchar(100),
+  PaymentOpr int,
+  PaymentSup int,
+  PaymentRemarks varchar(255),
+  TDSAmount money,
+  PaymentMode smallint,
+  DailyAuto int,
+  TDSTaxPatternNo smallint,
+  Status int,
+  STaxPatternNo smallint,
+  STAXAmount money,
+  VendorCode int,
+  PartyAcno numeric(18,0),
+  TaxPayAcno numeric(18,0),
+  PRIMARY KEY (BranchCode, DailyTrnNo, TrnDate)
+)
+GO

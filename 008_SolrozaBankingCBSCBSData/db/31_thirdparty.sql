@@ -138,3 +138,118 @@ CREATE TABLE CommemoRativeMst (
   PRIMARY KEY (Auto)
 )
 GO
+-- Share scripts (companies) the DP/share trading deals in (bShareScriptMaster), numbered by Auto.
+CREATE TABLE ShareScriptMaster (
+  Auto int NOT NULL,
+  ScriptCode varchar(50),
+  CompanyName varchar(100),
+  ShareNature varchar(50),
+  StockExchg smallint,
+  LastPrice money,
+  LastPriceDate datetime,
+  FaceValue money,
+  Margin decimal(9,4),
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PaidCapital money,
+  FIIWarning money,
+  NRIwarning money,
+  FIIOver money,
+  NRIOver money,
+  Contact varchar(100),
+  ISIMCode varchar(50),
+  Address1 varchar(255),
+  Address2 varchar(255),
+  Address3 varchar(255),
+  City int,
+  Pin varchar(20),
+  SecNature int,
+  CorrectionOpr int,
+  CorrectionSpr int,
+  TrnBase int,
+  TrnNature int,
+  BuyingMargin decimal(9,4),
+  SellingMargin decimal(9,4),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Transporters (bTransportMaster), per code and branch.
+CREATE TABLE TransportMaster (
+  Code int NOT NULL,
+  TransportName varchar(100),
+  Address1 varchar(255),
+  Address2 varchar(255),
+  Address3 varchar(255),
+  City varchar(50),
+  branchCode int NOT NULL,
+  Status smallint,
+  Operator smallint,
+  supervisor smallint,
+  PRIMARY KEY (Code, branchCode)
+)
+GO
+-- Market prices of a share script by date (bShareRateHistory), numbered by Auto.
+CREATE TABLE ShareRateHistory (
+  Auto int NOT NULL,
+  ScriptCode varchar(50),
+  EffectiveDate datetime,
+  Price money,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Insurance sold with a voucher (bTppInsuranceTrn), one row a voucher.
+CREATE TABLE TppInsuranceTrn (
+  TrnDate datetime NOT NULL,
+  Acno numeric(18,0),
+  DailyAuto int NOT NULL,
+  TPPAuto int,
+  IsCustomer smallint,
+  CustNo int,
+  AgentCode int,
+  InsuCompany int,
+  InsuranceType int,
+  InsurancePeriod int,
+  InsuranceDate datetime,
+  InsuranceAmount money,
+  InsuRenewalDate datetime,
+  InsuMaturityAmt money,
+  PremiumFreq int,
+  PremiumAmount money,
+  Opr int,
+  Spr int,
+  Status tinyint,
+  Authorised tinyint,
+  PRIMARY KEY (TrnDate, DailyAuto)
+)
+GO
+-- Vendors paid through other payments (bVendorMaster), by code.
+CREATE TABLE VendorMaster (
+  Code int NOT NULL,
+  SelfBankAcNo numeric(18,0),
+  OtherBankAcNo numeric(18,0),
+  OtherBankAcDetail varchar(255),
+  Name varchar(100),
+  VendorAddress1 varchar(255),
+  VendorAddress2 varchar(255),
+  VendorAddress3 varchar(255),
+  VendorCity varchar(50),
+  VendorPin varchar(20),
+  Phone1 varchar(30),
+  Phone2 varchar(30),
+  ContactPerson varchar(100),
+  WithholdingChgPerc decimal(9,4),
+  EntyOpr int,
+  EntryNode int,
+  EntryDate datetime,
+  Entrytime datetime,
+  Status smallint,
+  DefaultTaxPattern varchar(20),
+  PRIMARY KEY (Code)
+)
+GO

@@ -90,3 +90,31 @@ CREATE TABLE SecurityNature (
   PRIMARY KEY (Code)
 )
 GO
+-- Dividend paid to members through a society's account (dTranSociety inserts it by position in this column order).
+CREATE TABLE TrnDividendDtl (
+  autoid bigint NOT NULL,
+  TDBatchNumber int,
+  ScrollId int,
+  dracno numeric(18,0),
+  amount money,
+  resolutionno varchar(50),
+  rate decimal(9,4),
+  trndate datetime,
+  memberacno numeric(18,0),
+  societyacno numeric(18,0),
+  year varchar(20),
+  particulars varchar(255)
+)
+GO
+-- Resolutions of the society (bsocietyResolution in clsSimpleInterestMaster.vb), by code.
+CREATE TABLE SocietyResolutionMst (
+  Code varchar(20) NOT NULL,
+  ResolutionDate datetime,
+  Description varchar(255),
+  Remarks varchar(255),
+  Status smallint,
+  EntryDateTime datetime,
+  Operator int,
+  PRIMARY KEY (Code)
+)
+GO

@@ -88,3 +88,31 @@ CREATE TABLE IBITTransactions (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+-- Transfers through the shared banks' network (dTrnNetClub): the server numbers Auto; UniqueNumber finds a transfer.
+CREATE TABLE TrnNetclub (
+  trndate datetime,
+  uniquenumber int,
+  tdbatchnumber int,
+  scrollid int,
+  amount money,
+  particulars varchar(255),
+  orgcrdr tinyint,
+  orgbankid int,
+  orgbankname varchar(100),
+  orgbranchid int,
+  orgbranchname varchar(100),
+  respbankid int,
+  respbankname varchar(100),
+  respbranchid int,
+  respbranchname varchar(100),
+  orguser int,
+  status tinyint,
+  entrytime datetime,
+  reversalnumber int,
+  reversalauto int,
+  reversaltime datetime,
+  Auto int IDENTITY(1,1) NOT NULL,
+  LockForReversal smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -251,3 +251,24 @@ IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
   PRIMARY KEY (Acno, DepositNumber, TrnDate)
 )
 GO
+-- The accounts whose balances make up a line of a statistical return (dGLStatisticRep).
+CREATE TABLE STMAPACNO (
+  REPNO int,
+  ALMNO int,
+  ACNOS varchar(1000),
+  ACPERCN decimal(9,4),
+  BALCRDR smallint
+)
+GO
+-- Statistical returns built from GL balances (dGLStatisticRep), one row a return.
+CREATE TABLE STREPORTMST (
+  REPNO int NOT NULL,
+  TITLE varchar(200),
+  DESCR varchar(255),
+  REPHEADER varchar(1000),
+  REPFOOTER varchar(1000),
+  FORALLBRANCHES smallint,
+  REPMERGE smallint,
+  PRIMARY KEY (REPNO)
+)
+GO

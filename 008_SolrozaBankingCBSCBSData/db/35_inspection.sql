@@ -24,3 +24,92 @@ CREATE TABLE RequestQueue (
   ApplicantPinCode numeric(10,0), ApplicantBirthDate datetime
 )
 GO
+-- Accounts whose statement is e-mailed (bStatementByEmail), numbered by Auto.
+CREATE TABLE StatementByEmail (
+  Acno numeric(18,0),
+  STatementDate datetime,
+  Frequency int,
+  Oprator int,
+  EntryNode int,
+  EntryDate datetime,
+  Status smallint,
+  EmailSendDate datetime,
+  IsCreditCard smallint,
+  PaymentDueDate datetime,
+  ReportType smallint,
+  Spr int,
+  Authorised smallint,
+  Authonode int,
+  AuthoDate datetime,
+  Auto int NOT NULL,
+  Emailid varchar(100),
+  AdditionalEmailId varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Statements printed for an account or customer (bStatementPrintLog), numbered by Auto.
+CREATE TABLE StatementPrintLog (
+  Auto int NOT NULL,
+  CustNo int,
+  Acno numeric(18,0),
+  DepositNo smallint,
+  StatementDate datetime,
+  TotalRecords int,
+  ChargesApplied smallint,
+  Operator int,
+  Startdate datetime,
+  EndDate datetime,
+  NodeID int,
+  ClientIP varchar(50),
+  BranchCode int,
+  NoOfTimePrinted int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Statements e-mailed, one row a sending (dStatementByEmail.AddToStatementByEmailHistory; the server numbers Auto).
+CREATE TABLE StatementByEmailHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  StatementDate datetime,
+  Frequency smallint,
+  EmailSendDate datetime,
+  Oprator int,
+  EntryNode int,
+  EntryDate datetime,
+  Status smallint,
+  Remarks varchar(255),
+  PDFCreated smallint,
+  Workingdate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The mail server statements go out through (dStatementByEmail.SetSMTPDetails; the server numbers Auto).
+CREATE TABLE SMTPDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  WorkingDate datetime,
+  ServerName varchar(100),
+  UserID varchar(100),
+  Password varchar(100),
+  PortNumber int,
+  EntryOpr int,
+  EntryNode int,
+  EntryDate datetime,
+  Status smallint,
+  Authorised smallint,
+  Supervisor int,
+  AuthoNode int,
+  AuthoDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Pages printed of a logged statement (dStatementPrintLog).
+CREATE TABLE StatementPrintLogDetail (
+  Auto int IDENTITY(1,1),
+  LogAuto int,
+  StartPage int,
+  EndPage int,
+  PrintTime datetime,
+  PrintType smallint,
+  PrintFormat smallint
+)
+GO
