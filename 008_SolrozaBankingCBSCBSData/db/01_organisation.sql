@@ -589,3 +589,95 @@ CREATE TABLE ScheduleTypeMst (
   PRIMARY KEY (Code)
 )
 GO
+-- Sub-purposes, a statistics list of dStatistics (per code and language); a purpose's StartCode/EndCode bound them.
+CREATE TABLE SubPurpose (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Share transaction kinds, a statistics list of dStatistics (per code and language).
+CREATE TABLE ScriptTransaction (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Segments, a statistics list of dStatistics (per code and language).
+CREATE TABLE Segment (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Natures of shares held as security, a statistics list of dStatistics (per code and language).
+CREATE TABLE ShareSecurityNature (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Small-scale industry codes, a statistics list of dStatistics (per code and language).
+CREATE TABLE SSI (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Tahsils of a district (dLDB), per code and language.
+CREATE TABLE Tahsil (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  DistCode smallint,
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Thanas of a tahsil (dLDB), per code and language.
+CREATE TABLE Thana (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  TahsilCode smallint,
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Tax locations (bTaxLocation; dTaxLocation numbers Code).
+CREATE TABLE TaxLocation (
+  Code int NOT NULL,
+  Descr varchar(100),
+  CommCode varchar(20),
+  PRIMARY KEY (Code)
+)
+GO
+-- SCC codes, a statistics list of dStatistics (per code and language).
+CREATE TABLE SCC (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Twenty-point programme codes, a statistics list of dStatistics (per code and language).
+CREATE TABLE TwentyPoint (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- Purposes of a transaction, a statistics list of dStatistics (per code and language); dTrnSpl reads whether a reference is needed and unique.
+CREATE TABLE TrnPurpose (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  RefNoRequired smallint,
+  RefNoUnique smallint,
+  PRIMARY KEY (Code, LangID)
+)
+GO

@@ -259,3 +259,29 @@ CREATE TABLE UserTransferMst (
   PRIMARY KEY (Auto, UserCode)
 )
 GO
+-- A record of the terminals master being cut down (dTerminals.UploadTerminalMst inserts by position: when, count after, count before, operator, the statement).
+CREATE TABLE TerminalBackupDtl (
+  BackupDate datetime,
+  CountAfter int,
+  CountBefore int,
+  Opr int,
+  SQLText varchar(4000)
+)
+GO
+-- Silent interest waived on an account, logged with who did it (dAccessLog; the server numbers Auto).
+CREATE TABLE SilentInterestWaiveHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  InterestInd7 money,
+  PenalInterestInd7 money,
+  DrInterestApplDate datetime,
+  WorkingDate datetime,
+  Entrytime datetime,
+  Opr int,
+  EntryNode int,
+  ClientIP varchar(50),
+  MacAuto int,
+  AppServerName varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO

@@ -1234,3 +1234,12 @@ CREATE TABLE SuspenseEntryDetails (
   PRIMARY KEY (AutoNo)
 )
 GO
+-- The other currencies received in a currency conversion, by the receipt's cashier auto (dTrnCurrencyConversion joins them).
+CREATE TABLE TrnOtherCurrencyDetails (
+  auto int,
+  TrnDate datetime,
+  BranchCode int,
+  receiptcashierauto int,
+  currencycode varchar(10)
+)
+GO

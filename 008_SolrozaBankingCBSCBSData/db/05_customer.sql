@@ -914,3 +914,15 @@ CREATE TABLE ThumbImpressions (
   PRIMARY KEY (Auto)
 )
 GO
+-- Transactions made with a customer's device (fingerprint) check (dFPData inserts by position: by, branch, customer, account, for, operator, time, node).
+CREATE TABLE TransWithDeviceAccessLog (
+  TransBy varchar(50),
+  BranchCode int,
+  CustNo int,
+  AcNo numeric(18,0),
+  TransFor varchar(100),
+  Opr int,
+  EntryTime datetime,
+  NodeId int
+)
+GO

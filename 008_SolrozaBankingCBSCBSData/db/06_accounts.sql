@@ -987,3 +987,26 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (3, 139, 'LogNumber', 0, 'LogNumber', 'AccountMaster', 1),
   (3, 140, 'ApplicationNumber', 0, 'ApplicationNumber', 'AccountMaster', 1)
 GO
+-- TD link rows of an account taken off (dTDLink copies the TDLink row, all its columns, in TDLink's order).
+CREATE TABLE TDLinkDeActivate (
+  BranchCode int,
+  Acno numeric(18,0),
+  TDLinkAccount numeric(18,0),
+  BalanceOver money,
+  MinimunPeriod money,
+  Autorenewal smallint,
+  FDOn smallint,
+  PeriodDaysForFD smallint,
+  PeriodMonthsForFD smallint,
+  AmountForFD money,
+  FlexiOperator smallint,
+  FlexiSupervisor smallint,
+  FlexiStatus smallint,
+  IsFlexiAuthorised smallint,
+  FDRatePattern smallint,
+  IsNewFDAcOnActive tinyint,
+  MinBalForWithdrawal money,
+  TdLinkDate datetime,
+  TdDeactivateDate datetime
+)
+GO

@@ -520,3 +520,28 @@ CREATE TABLE TrnPurposeDetails (
   ScrollID int
 )
 GO
+-- GL/PL vouchers approved by an officer beyond a user's passing limit (dPassingLevel), one row a voucher.
+CREATE TABLE TrnApprovalForGLPL (
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  ScrollId int,
+  TDBatchNumber int,
+  TrnAmount money,
+  CurrencyCode varchar(10),
+  ApprovedOpr int,
+  ApprovedNode int,
+  Status smallint
+)
+GO
+-- Memo remarks entered against a voucher (bTrnMemoDetails), numbered by Auto.
+CREATE TABLE TrnMemoDetails (
+  Auto int NOT NULL,
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  Remarks varchar(255),
+  Operator int,
+  PRIMARY KEY (Auto)
+)
+GO

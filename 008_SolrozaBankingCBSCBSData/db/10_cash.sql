@@ -153,3 +153,41 @@ CREATE TABLE Trncashdetails (
   PRIMARY KEY (Auto, TrnDate, BranchCode)
 )
 GO
+-- Teller entries reversed (bTrnTellerReversals), numbered by auto.
+CREATE TABLE TrnTellerReversals (
+  branchcode int,
+  trndate datetime,
+  cashierauto int,
+  dailyauto int,
+  amount money,
+  particulars varchar(255),
+  status smallint,
+  authorised smallint,
+  operator int,
+  supervisor int,
+  entrynode int,
+  authonode int,
+  auto int NOT NULL,
+  PRIMARY KEY (auto)
+)
+GO
+-- Foreign currency exchanged at the counter with the customer's identity (bTrnCashierExchange), numbered by Auto.
+CREATE TABLE TrnCashierExchange (
+  Auto int NOT NULL,
+  CashierAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  Amount money,
+  Name varchar(100),
+  IdentityNo varchar(50),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  PinCode varchar(20),
+  City varchar(50),
+  Country varchar(50),
+  Particulars varchar(255),
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO

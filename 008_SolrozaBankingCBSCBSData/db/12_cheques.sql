@@ -150,3 +150,13 @@ CREATE TABLE ProductIntegration (
   PRIMARY KEY (Code)
 )
 GO
+-- Cheques printed from the system for an account (dChqDetails reads and marks them used).
+CREATE TABLE VirtualChequeBook (
+  auto int,
+  acno numeric(18,0),
+  chequenumber int,
+  amount money,
+  printdate datetime,
+  status smallint
+)
+GO

@@ -334,3 +334,28 @@ CREATE TABLE TrnClearingAscii (
   PRIMARY KEY (BranchCode, BatchId, BatchSrNo)
 )
 GO
+-- The several credits of one forward-clearing cheque (bTrnForwardClgMultipleCredit), as TrnClgMultipleCredit.
+CREATE TABLE TrnForwardClgMultipleCredit (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  CreditID smallint NOT NULL,
+  Acno numeric(18,0),
+  Amount money,
+  CreditAcno numeric(18,0),
+  CreditVoucherNature smallint,
+  CreditVoucherRefer varchar(50),
+  CreditSingleSlip smallint,
+  CreditDate datetime,
+  Particulars varchar(255),
+  ValueAuto int,
+  ValueDate datetime,
+  PRIMARY KEY (Auto, TrnDate, BranchCode, CreditID)
+)
+GO
+-- Sub-member banks of the inward clearing (dInwardClearingFile numbers MemberNumber and saves the client's rows).
+CREATE TABLE SubMemberBanks (
+  MemberNumber int NOT NULL,
+  PRIMARY KEY (MemberNumber)
+)
+GO

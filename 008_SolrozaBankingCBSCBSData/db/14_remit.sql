@@ -532,3 +532,61 @@ CREATE TABLE ValidExtension (
   Size int
 )
 GO
+-- Parties an account may pay or be paid by through an external file (bThirdPartyMapping), numbered by Auto.
+CREATE TABLE ThirdPartyMapping (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  PartyName varchar(100),
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Beneficiaries of travellers' cheques (bTCBeneficiaryMaster), by code.
+CREATE TABLE TCBeneficiaryMaster (
+  BranchCode int,
+  Code int NOT NULL,
+  Title varchar(20),
+  FirstName varchar(100),
+  MiddleName varchar(100),
+  LastName varchar(100),
+  FatherName varchar(100),
+  GrandFatherName varchar(100),
+  Sex varchar(10),
+  Nationality int,
+  Passportno varchar(30),
+  PassportIssuePlace varchar(50),
+  PassportIssueDate datetime,
+  PassportExpiryDate datetime,
+  EmployerName varchar(100),
+  ResAddress1 varchar(255),
+  ResAddress2 varchar(255),
+  ResAddress3 varchar(255),
+  ResCity varchar(50),
+  ResCityCode int,
+  ResPhone1 varchar(30),
+  ResPhone2 varchar(30),
+  OffPhone1 varchar(30),
+  OffPhone2 varchar(30),
+  CellPhone varchar(30),
+  Fax varchar(30),
+  Email varchar(100),
+  Status int,
+  Opr int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Signature, photograph and proofs of a travellers' cheque beneficiary (bTCBeneficiarySignatures), numbered by AutoNo.
+CREATE TABLE TCBeneficiarySignatures (
+  AutoNo int NOT NULL,
+  BeneficiaryCode int,
+  Sign image,
+  Photo image,
+  Proof1 image,
+  Proof2 image,
+  ThumbTextFIR text,
+  status smallint,
+  Authorised smallint,
+  PrevAutoNo int,
+  PRIMARY KEY (AutoNo)
+)
+GO

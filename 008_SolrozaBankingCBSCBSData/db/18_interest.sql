@@ -49,3 +49,24 @@ CREATE TABLE SimpleInterestMaster (
   Npastatus int
 )
 GO
+-- Temporary overdraft rules per account type (bTODEntryParameter).
+CREATE TABLE TODEntryParameter (
+  AutoNo int NOT NULL,
+  TODAllowedUpToTotLimit money,
+  TotalLimitPer decimal(9,4),
+  MaxTodAllowedInMonth int,
+  ACBASETYPE smallint,
+  ACTYPE smallint,
+  MidDays int,
+  MaxDays int,
+  PeriodBtwTwoTOD int,
+  TODNotallowedFromMth int,
+  TODNotAllowedToMth int,
+  PeriodAfterAcOpen int,
+  ToddaysUpto smallint,
+  TODrateUPto decimal(9,4),
+  TodDaysAbove smallint,
+  TODRateAbove decimal(9,4),
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -381,3 +381,38 @@ CREATE TABLE SubsidyRecDetails (
   PRIMARY KEY (AcNo, BranchCode, SrNo)
 )
 GO
+-- Late and silent interest and charges a loan voucher recovers (bTrnAdvanceDetails), one row a voucher.
+CREATE TABLE TrnAdvanceDetails (
+  TrnDate datetime NOT NULL,
+  DailyAuto int NOT NULL,
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0),
+  LateIntDue money,
+  LateIntRec money,
+  SilentIntRec money,
+  Silentcharges money,
+  SilentPenal money,
+  PRIMARY KEY (TrnDate, DailyAuto, BranchCode)
+)
+GO
+-- Murabaha (cost-plus) loan postings with their principal and profit parts (bTrnLoanMurabaha), numbered by Auto.
+CREATE TABLE TrnLoanMurabaha (
+  Auto int NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  DrAcNo numeric(18,0),
+  TrnDate datetime,
+  Amount money,
+  PrincipleAmt money,
+  IntAmt money,
+  Particulars varchar(255),
+  Opr int,
+  EntryNode smallint,
+  Spr int,
+  Authorised smallint,
+  AuthoNode smallint,
+  Status smallint,
+  TDBatchNumber int,
+  PRIMARY KEY (Auto)
+)
+GO

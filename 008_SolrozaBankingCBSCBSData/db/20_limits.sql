@@ -469,3 +469,31 @@ CREATE TABLE SecuritySubDetails (
   PRIMARY KEY (SecurityId, SrNo)
 )
 GO
+-- Temporary overdrafts allowed on SB/CA accounts (dDailytransactions.InsertSBCATODEntry numbers auto).
+CREATE TABLE TrnTODHistory (
+  auto int NOT NULL,
+  acno numeric(18,0),
+  limitno smallint,
+  custcrlineno int,
+  trnautono int,
+  trnbranchcode int,
+  trndate datetime,
+  operator int,
+  terminalid int,
+  status smallint,
+  authorised smallint,
+  PRIMARY KEY (auto)
+)
+GO
+-- Documents a security nature requires (dDocumentReceiveMaster lists those not yet received).
+CREATE TABLE SecurityDocument (
+  SecurityNature smallint,
+  DocId int
+)
+GO
+-- Rates of securities (dSecurityRateMaster), by code.
+CREATE TABLE SecurityRateMaster (
+  Code int NOT NULL,
+  PRIMARY KEY (Code)
+)
+GO

@@ -339,3 +339,28 @@ CREATE TABLE VATPattern (
   PRIMARY KEY (Auto)
 )
 GO
+-- Charges an account is spared (bSkipcharges), one row an account.
+CREATE TABLE SkipCharges (
+  Acno numeric(18,0) NOT NULL,
+  MobCharges money,
+  chg1 smallint,
+  chg2 smallint,
+  chg3 smallint,
+  opr int,
+  Entrynode int,
+  CorrEntrynode int,
+  status smallint,
+  EntryTime datetime,
+  Corropr int,
+  CorrTime datetime,
+  PRIMARY KEY (Acno)
+)
+GO
+-- VAT patterns by period (dVATPattern reads them by pattern number and date).
+CREATE TABLE VATTaxPattern (
+  PatternNo varchar(20),
+  PatternDesc varchar(100),
+  EffectiveFrom datetime,
+  EffectiveTo datetime
+)
+GO

@@ -146,3 +146,75 @@ CREATE TABLE TDSProjection (
   WithoutTDS smallint
 )
 GO
+-- TDS to recover on a customer's closed deposits (dTDSRatePattern inserts by position in this column order; bTDSMaster clears it).
+CREATE TABLE TDSReceivable (
+  CustomerNo int,
+  Acno numeric(18,0),
+  DepositNo smallint,
+  TDSPaidDate datetime,
+  IntAmt money,
+  TDSAmt money,
+  TDSPaid money,
+  PayAcNo numeric(18,0),
+  PayDepNo smallint
+)
+GO
+-- TDS corrections waiting to be posted (bTDSCorrectionQueue), numbered by Auto.
+CREATE TABLE TDSCorrectionQueue (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  TrnDate datetime,
+  ProvisionDate datetime,
+  DepositAmount money,
+  DepositDate datetime,
+  InterestRate decimal(9,4),
+  InterestAmount money,
+  ITCode smallint,
+  TaxRate decimal(9,4),
+  TDSAmount money,
+  TDSMaturityAmount money,
+  Operator int,
+  Supervisor int,
+  PaymentDate datetime,
+  PaymentBank varchar(100),
+  PaymentBranch varchar(100),
+  PaymentRemark varchar(255),
+  PaymentOperator int,
+  PaymentSupervisor int,
+  ReversalDate datetime,
+  ReversalAcno numeric(18,0),
+  ReversalRemark varchar(255),
+  ReversalOperator int,
+  ReversalSupervisor int,
+  ReversalInd smallint,
+  ReversalTRNType smallint,
+  CustNo int,
+  Accounting smallint,
+  Authorised smallint,
+  DailyAuto int,
+  GovPayNode int,
+  PaymentMode smallint,
+  OldReversalInd smallint,
+  TDSOrgAutoNo int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- TDS exemptions of earlier years (dTDSExemption copies every TDSExemption row, all its columns, in TDSExemption's order).
+CREATE TABLE TDSExemptionHistory (
+  Auto int,
+  CustomerNumber int,
+  AcNo numeric(18,0),
+  DepositNo smallint,
+  IsFifteenHRec smallint,
+  FifteenHRecDate datetime,
+  IsExmpted smallint,
+  ExemptionReason varchar(200),
+  Remarks varchar(200),
+  Operator int,
+  Supervisor int,
+  Status int,
+  IsAuthorised tinyint
+)
+GO

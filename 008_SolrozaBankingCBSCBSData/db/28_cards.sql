@@ -490,3 +490,133 @@ CREATE TABLE TrnAudit (
   PRIMARY KEY (AuditSrNo, MsgIDCode)
 )
 GO
+-- Bills paid through the delivery channels (dTrnDABSBillPayment), found by UniqueID.
+CREATE TABLE TrnDABSBillPayment (
+  auto int,
+  UniqueID numeric(18,0),
+  TrnDate datetime,
+  TDBatchNumber int,
+  ScrollID int,
+  DebitAcNo numeric(18,0),
+  CreditAcno numeric(18,0),
+  Amount money,
+  Particulars varchar(255),
+  PaymentRefNo varchar(50),
+  CustomerName varchar(100),
+  Opr varchar(20),
+  EntryTime datetime
+)
+GO
+-- Transfers through the financial-inclusion agents' devices (dTrnFinInc; the server numbers Auto), found by UTN and agent.
+CREATE TABLE TrnFinInc (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  UTN numeric(18,0),
+  AgentCode int,
+  DeviceId varchar(50),
+  TDBatchNumber int,
+  ScrollId int,
+  Amount money,
+  OrgCRDR tinyint,
+  OrgUser int,
+  EntryTime datetime,
+  Status tinyint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Mobile and other service charges paid through the channels (dTrnMobileCharge).
+CREATE TABLE TrnServices (
+  UniqueID numeric(18,0),
+  TrnDate datetime,
+  TDBatchNumber int,
+  ScrollID int,
+  DebitAcNo numeric(18,0),
+  CreditAcno numeric(18,0),
+  Amount money,
+  Particulars varchar(255),
+  RefNo varchar(50),
+  Opr varchar(20),
+  ServiceType varchar(20),
+  CompanyType varchar(20),
+  CustomerName varchar(100)
+)
+GO
+-- Tickets booked through the channels (dTrnTicketBook).
+CREATE TABLE TrnTicketBook (
+  UniqueBookID numeric(18,0),
+  TrnDate datetime,
+  TDBatchNumber int,
+  ScrollID int,
+  DebitAcNo numeric(18,0),
+  CreditAcno numeric(18,0),
+  Amount money,
+  Particulars varchar(255),
+  BookingRefNo varchar(50),
+  CustomerName varchar(100),
+  BookingOpr varchar(20),
+  EntryTime datetime
+)
+GO
+-- DTH recharges paid through internet banking (dTrnIBPayments), one row a voucher.
+CREATE TABLE TrnDTHRecharge (
+  DailiyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  TDBatchNumber int,
+  DebitAcNo numeric(18,0),
+  CreditAcno numeric(18,0),
+  Amount money,
+  Particulars varchar(255),
+  RefNo varchar(50),
+  ProviderId int,
+  ProviderName varchar(100),
+  entrytime datetime,
+  PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
+)
+GO
+-- Bills paid through internet banking (dTrnIBPayments), one row a voucher.
+CREATE TABLE TrnIBBillPresentmentPay (
+  DailiyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  CompanyCode varchar(20),
+  ServiceNumber varchar(50),
+  BillNumber varchar(50),
+  PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
+)
+GO
+-- Insurance premiums paid through internet banking (dTrnIBPayments), one row a voucher.
+CREATE TABLE TrnIBInsuPremiumPayment (
+  DailiyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  InsuCompanyCode varchar(20),
+  PolicyNo varchar(50),
+  PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
+)
+GO
+-- Donations to a pilgrim place paid through internet banking (dTrnIBPayments), one row a voucher.
+CREATE TABLE TrnIBPilgrimDonation (
+  DailiyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  PilgrimCode varchar(20),
+  NameoftheDonor varchar(100),
+  AddressOfDonor varchar(255),
+  TelephoneNo varchar(30),
+  EmailId varchar(100),
+  TypeofDonation smallint,
+  PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
+)
+GO
+-- Students' fees paid through internet banking (dTrnIBPayments), one row a voucher.
+CREATE TABLE TrnIBStudentFeesPay (
+  DailiyAuto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  InstitutionCode varchar(20),
+  StudentRegNo varchar(50),
+  StudentDOB datetime,
+  PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
+)
+GO

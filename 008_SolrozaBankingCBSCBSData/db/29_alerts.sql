@@ -117,3 +117,23 @@ CREATE TABLE SuspiciousTypes (
   PRIMARY KEY (Code, LangID)
 )
 GO
+-- The SMS gateway account circulars go out through (dStatementByEmail reads row Auto 1).
+CREATE TABLE URLSMSParameters (
+  Auto int NOT NULL,
+  OwnerName varchar(100),
+  APIUserID varchar(100),
+  APIPassword varchar(100),
+  OwnerNamePromo varchar(100),
+  APIUserIDPromo varchar(100),
+  APIPasswordPromo varchar(100),
+  EntryOpr int,
+  EntryDate datetime,
+  EntryNode int,
+  LastCorrOpr int,
+  LastCorrDate datetime,
+  LastCorrNode int,
+  UserID varchar(100),
+  UPassword varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO

@@ -250,3 +250,35 @@ CREATE TABLE Trnothpayment (
   PRIMARY KEY (BranchCode, DailyTrnNo, TrnDate)
 )
 GO
+-- Haj pilgrims' payments taken with a voucher (bHajTransaction; dHajTransaction numbers Auto).
+CREATE TABLE TrnHajTransactions (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  Particulars varchar(255),
+  Operator int,
+  Supervisor int,
+  RefDailyAutoNo int,
+  Status smallint,
+  PilgrimName varchar(100),
+  PilgrimFName varchar(100),
+  Province varchar(50),
+  MinistrySrNo varchar(50),
+  Amount money,
+  BankFee money,
+  TotalAmount money,
+  CurrencyCode varchar(10),
+  HajType varchar(20),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Taxes paid through internet banking with the GL head they are credited to (dTaxLocation, dIBTaxPayment).
+CREATE TABLE TaxMaster (
+  Code int NOT NULL,
+  TaxName varchar(100),
+  GLAccountNo numeric(18,0),
+  IBApplicable smallint,
+  PRIMARY KEY (Code)
+)
+GO

@@ -253,3 +253,55 @@ CREATE TABLE VendorMaster (
   PRIMARY KEY (Code)
 )
 GO
+-- Mutual fund units sold with a voucher (bTPPMutualFundTrn), one row a voucher.
+CREATE TABLE TppMutualFundTrn (
+  TrnDate datetime NOT NULL,
+  Acno numeric(18,0),
+  DailyAuto int NOT NULL,
+  TPPAuto int,
+  IsCustomer smallint,
+  CustNo int,
+  AgentCode int,
+  Company int,
+  FundScheme int,
+  FundDate datetime,
+  Amount money,
+  NoofUnits decimal(18,4),
+  NAVPRICE decimal(18,4),
+  YieldBenchMark decimal(9,4),
+  ActualYield decimal(9,4),
+  EntryLoadChg money,
+  ExitLoadChg money,
+  Opr int,
+  Spr int,
+  Status tinyint,
+  Authorised tinyint,
+  PRIMARY KEY (TrnDate, DailyAuto)
+)
+GO
+-- Third-party products (bonds, deposits of others) sold at a branch (bTrnThirdPartyProduct), keyed by branch, date and auto.
+CREATE TABLE TrnThirdPartyProduct (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  ProductCode int,
+  ApplicantName varchar(100),
+  ApplicantAdd1 varchar(100),
+  ApplicantAdd2 varchar(100),
+  ApplicantAdd3 varchar(100),
+  ApplicantCity varchar(100),
+  ApplicantPin varchar(20),
+  FormNumber varchar(30),
+  ApplicationDate datetime,
+  PrincipalAmount money,
+  AmountReceive money,
+  PeriodYear smallint,
+  PeriodMonth smallint,
+  PeriodDays smallint,
+  Rate decimal(9,4),
+  Units decimal(18,4),
+  Status varchar(10),
+  BrokerCode smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

@@ -116,3 +116,16 @@ CREATE TABLE TrnNetclub (
   PRIMARY KEY (Auto)
 )
 GO
+-- Inter-branch schedules kept per branch (dScheduleBranch).
+CREATE TABLE ScheduleBranch (
+  Schedule varchar(50) NOT NULL,
+  BranchCode int NOT NULL,
+  PRIMARY KEY (Schedule, BranchCode)
+)
+GO
+-- Inter-branch schedules kept at the head office (dScheduleHO).
+CREATE TABLE ScheduleHO (
+  Schedule varchar(50) NOT NULL,
+  PRIMARY KEY (Schedule)
+)
+GO

@@ -272,3 +272,36 @@ CREATE TABLE STREPORTMST (
   PRIMARY KEY (REPNO)
 )
 GO
+-- The lines of a statistical return and how each is worked out (dGLStatisticRep), per return and line.
+CREATE TABLE STMAP (
+  REPNO int NOT NULL,
+  ALMNO int NOT NULL,
+  ALMDESC varchar(255),
+  ALMFLAG varchar(10),
+  FLAGVALUE varchar(100),
+  ISPRINT smallint,
+  ENTUSERID varchar(20),
+  ENTRYDT datetime,
+  MODUSERID varchar(20),
+  MODIFYDT datetime,
+  NETFIGAS varchar(10),
+  NEWPAGEBEF smallint,
+  SPECIALFLD varchar(100),
+  AUTOBRWISE smallint,
+  REFNO int,
+  BRANCHCODE varchar(100),
+  RISKPER decimal(9,4),
+  CONVFCT decimal(15,6),
+  STDRATIO decimal(9,4),
+  SHOWWODECIMAL smallint,
+  SHOWWORND smallint,
+  RNDEFFECT smallint,
+  REFREPNO int,
+  CHKRNDFORNO1 int,
+  CHKRNDFORNO2 int,
+  CRIND varchar(10),
+  DRIND varchar(10),
+  SHOWLR smallint,
+  PRIMARY KEY (REPNO, ALMNO)
+)
+GO

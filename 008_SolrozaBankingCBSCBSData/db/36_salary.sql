@@ -67,3 +67,13 @@ CREATE TABLE StaffsalaryApproval (
   Status smallint
 )
 GO
+-- The employees of an organisation's department as their last salary bag gave them (dSalaryBagEmpTransactions copies them in this column order).
+CREATE TABLE SalaryBagEmpMaster (
+  OrgCode smallint,
+  DeptCode int,
+  EmpCode varchar(20),
+  EmpName varchar(100),
+  SalaryAmt money,
+  PayMode smallint
+)
+GO

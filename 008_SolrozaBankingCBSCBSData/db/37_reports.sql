@@ -7,3 +7,134 @@ CREATE TABLE StoredProcParameters (
     Status tinyint NULL
 )
 GO
+-- Vehicles held as security for a loan, as the society and loan reports read them.
+CREATE TABLE VehicleSecurity (
+  Acno numeric(18,0),
+  SerialNumber smallint,
+  Type smallint,
+  VehicleType smallint,
+  Make varchar(50),
+  MfgYear smallint,
+  VehicleNumber varchar(30),
+  RegistrationNumber varchar(30),
+  Regno varchar(30),
+  RegDate datetime,
+  Registrationdate datetime,
+  ChasisNumber varchar(50),
+  EngineNo varchar(50),
+  Amount money,
+  SellerName varchar(100),
+  ValuationAmount money,
+  InvoiceAmount money,
+  InvoiceNumber varchar(50),
+  Invoicedate datetime,
+  PermintDetails varchar(100),
+  TaxAmount money,
+  taxpaiddate datetime,
+  taxpaidupto datetime,
+  HypothicationDate datetime,
+  fitnesscertNo varchar(50),
+  FitnessCertDate datetime,
+  fitnesscertUpto datetime,
+  BodybldginvNo varchar(50),
+  bodybldgdate datetime,
+  Bodybldgupto datetime,
+  KeyNo varchar(30),
+  keyrecvdate datetime,
+  KeyReleaseDate datetime,
+  status smallint
+)
+GO
+-- Companies whose bonds and shares are held as security, as the society report reads them.
+CREATE TABLE ScriptMaster (
+  code varchar(20),
+  name varchar(100)
+)
+GO
+-- Shares held as stock security for a loan, as the security loan report reads them.
+CREATE TABLE SharesStock_Security (
+  acno numeric(18,0),
+  branchcode int,
+  limitnumber smallint,
+  stockeffectivedate datetime
+)
+GO
+-- Vehicles held as security for a loan, as the security loan report reads them.
+CREATE TABLE Vehicle_Security (
+  acno numeric(18,0),
+  branchcode int,
+  registrationno varchar(30),
+  limitnumber smallint,
+  stockeffectivedate datetime
+)
+GO
+-- Shares held as stock security, as the DCB statement and the security report read them.
+CREATE TABLE ShareStockSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber smallint,
+  BondMatDate datetime
+)
+GO
+-- Shares and bonds held as security, as the society and security reports read them.
+CREATE TABLE ShareSecurity (
+  Acno numeric(18,0),
+  CompanyCode varchar(20),
+  CertificateNo varchar(50),
+  NoOfShares int,
+  IssueDate datetime,
+  MarketValue money,
+  DPID varchar(30),
+  DPNAME varchar(100),
+  ClientID varchar(30),
+  LienDate datetime,
+  ShareType smallint,
+  Bonddate datetime
+)
+GO
+-- Term deposits held as security for a loan, as the security reports read them.
+CREATE TABLE TermDepositSecurity (
+  acno numeric(18,0),
+  accountno numeric(18,0),
+  depositnumber smallint,
+  ReceiptNumber varchar(30),
+  securityType smallint,
+  limitnumber smallint,
+  DepositAmount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  MaturityAmount money,
+  status smallint
+)
+GO
+-- Customers' logins at touch-screen kiosks, as the head-office report reads them.
+CREATE TABLE TouchscreenLoginDetails (
+  AutoNo int,
+  UniqueId int,
+  UserId varchar(20),
+  CustNo int,
+  IpAddress varchar(50),
+  LogIn datetime,
+  LogOut datetime
+)
+GO
+-- Deposit interest by TDS slab, as the TDS slab report reads it.
+CREATE TABLE TDSlabWiseIntCalc (
+  acno numeric(18,0),
+  Acname varchar(100),
+  AcType smallint,
+  Alphacode varchar(20),
+  DepositNumber smallint,
+  ReceiptNo varchar(30),
+  FromDate datetime,
+  DepositAmount money,
+  RateOfInt decimal(9,4),
+  PeriodinDays int,
+  InterestAmount money,
+  InterestAmt money,
+  TDS money,
+  PayToAcno numeric(18,0),
+  Partwithdrawal money,
+  TrnDate datetime
+)
+GO
