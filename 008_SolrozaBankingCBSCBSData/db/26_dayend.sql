@@ -373,3 +373,9 @@ CREATE TABLE TBACBSBalance (
   CurrencyCode varchar(10)
 )
 GO
+-- Whether a cross-currency or currency-conversion entry has gone into the currency purchase/sale export
+-- (dFriTrans reads the earliest entry not yet exported).
+ALTER TABLE TrnCrossCurrency ADD ExportedInCurrPurSales smallint
+GO
+ALTER TABLE TrnCurrencyConversion ADD ExportedInCurrPurSales smallint
+GO

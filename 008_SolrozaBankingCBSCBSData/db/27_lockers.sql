@@ -277,3 +277,28 @@ CREATE TABLE ChargesMaster (
   PRIMARY KEY (ChargesNo)
 )
 GO
+-- Locker rent taken with a voucher (bTrnLocker): the columns its FillRs/FillProperties name that the day
+-- end's TrnLocker lacked, and the key dTrnLocker.GetRecord selects by (branch, date, auto).
+ALTER TABLE TrnLocker ADD
+  Acno numeric(18,0),
+  LockerType varchar(10),
+  LockerNumber int,
+  Amount money,
+  PeriodFrom datetime,
+  PeriodTo datetime,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(9,4),
+  CurrencyAmount money,
+  Particulars varchar(255),
+  Status tinyint,
+  ServiceTaxAmount money,
+  RentPeriod smallint
+GO
+ALTER TABLE TrnLocker ALTER COLUMN BranchCode int NOT NULL
+GO
+ALTER TABLE TrnLocker ALTER COLUMN TrnDate datetime NOT NULL
+GO
+ALTER TABLE TrnLocker ALTER COLUMN Auto int NOT NULL
+GO
+ALTER TABLE TrnLocker ADD PRIMARY KEY (BranchCode, TrnDate, Auto)
+GO
