@@ -441,7 +441,7 @@ CREATE TABLE TrnApproval (
   ApprovedDateTime datetime
 )
 GO
--- Documents scanned against a voucher (dTrnDocuments numbers Auto), passed or rejected with it.
+-- Documents scanned against a voucher (bTrnDocuments in bTrnImages.vb; dTrnDocuments numbers Auto), passed or rejected with it.
 CREATE TABLE TrnDocuments (
   Auto int NOT NULL,
   BranchCode int,
@@ -451,6 +451,9 @@ CREATE TABLE TrnDocuments (
   Description varchar(255),
   EntryOpr int,
   EntryDate datetime,
+  EntryTime datetime,
+  EntryNode int,
+  Document image,
   Status smallint,
   Authorised smallint,
   AuthoOpr int,
@@ -460,11 +463,12 @@ CREATE TABLE TrnDocuments (
   PRIMARY KEY (Auto)
 )
 GO
--- Photographs and identity documents of the person at a cash voucher (bTrnImages).
+-- Photographs and identity documents of the person at a cash voucher (bTrnImages), numbered by RecNo
+-- (dTrnImages.InsertUpdateRecord).
 CREATE TABLE TrnImages (
-  Auto int NOT NULL,
-  TrnDate datetime NOT NULL,
-  BranchCode int NOT NULL,
+  Auto int,
+  TrnDate datetime,
+  BranchCode int,
   Acno numeric(18,0),
   personname varchar(100),
   filename varchar(255),
@@ -475,22 +479,8 @@ CREATE TABLE TrnImages (
   RefAutoNo int,
   NicFileName varchar(255),
   PassportFileName varchar(255),
-  RecNo int,
-  DailyAuto int,
-  TransactionDate datetime,
-  Description varchar(255),
-  EntryOpr int,
-  EntryDate datetime,
-  EntryTime datetime,
-  EntryNode int,
-  Status int,
-  Authorised int,
-  AuthoOpr int,
-  AuthoDate datetime,
-  AuthoTime datetime,
-  AuthoNode int,
-  Document image,
-  PRIMARY KEY (BranchCode, TrnDate, Auto)
+  RecNo int NOT NULL,
+  PRIMARY KEY (RecNo)
 )
 GO
 -- Reward points worked out on an account's balance (bTrnPointDetails), numbered by Auto.
