@@ -535,3 +535,21 @@ CREATE TABLE TrnMemoDetails (
   PRIMARY KEY (Auto)
 )
 GO
+-- The day's vouchers counted per branch, operator and node (bDailyTransactions.WorkingSummary for the
+-- working date): branchCode, operator, entrynode and the nine counts in the order dDailytransactions
+-- builds them over a month table, here over the day's vouchers.
+CREATE VIEW workingsummaryuser AS
+  SELECT d.branchCode, d.operator, d.entrynode,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 1 AND dcc.branchcode = d.branchcode) AS crcash,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 2 AND dcc.branchcode = d.branchcode) AS crclg,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 3 AND dcc.branchcode = d.branchcode) AS crtrans,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr IN (1, 2, 3) AND dcc.branchcode = d.branchcode) AS TotalCredit,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 4 AND dcc.branchcode = d.branchcode) AS drcash,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 5 AND dcc.branchcode = d.branchcode) AS drclg,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 6 AND dcc.branchcode = d.branchcode) AS drtrans,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr IN (4, 5, 6) AND dcc.branchcode = d.branchcode) AS TotalDebit,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.branchcode = d.branchcode) AS Total
+  FROM DailyTransactions d
+  WHERE d.entrynode IS NOT NULL AND d.operator IS NOT NULL
+  GROUP BY d.branchcode, d.operator, d.entrynode
+GO
