@@ -389,3 +389,80 @@ GO
 -- The menu reports read each menu's name from MenuList_Net itself (ClsReport1/2, ClsReportHO).
 ALTER TABLE MenuList_Net ADD FunctionName varchar(100)
 GO
+-- Users disabled after wrong passwords (dUsers.AddInUsersDisableHistory numbers AutoNo).
+CREATE TABLE UsersDisableHistory (
+  AutoNo int NOT NULL,
+  AlphaCode varchar(20),
+  NodeID int,
+  NodeAddress varchar(100),
+  EntryDate datetime,
+  EntryTime datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Queries logged with who ran them (dAccessLog writes it with or without Auto).
+CREATE TABLE SQLQueryLog (
+  Auto int,
+  TableName varchar(100),
+  Query varchar(4000),
+  WorkingDate datetime,
+  Entrytime datetime,
+  OpratorOne int,
+  OpratorTwo int,
+  EntryNode int,
+  ClientIP varchar(50),
+  MacAuto int,
+  AppServerName varchar(100),
+  RowsAffected int,
+  QueryType smallint
+)
+GO
+-- Users grouped for GL head rights (the lists of dGLPLHeadMapping and the posting checks join it by user code).
+CREATE TABLE UserGroupMapping (
+  code int,
+  GroupName varchar(100),
+  SubGroupName varchar(100)
+)
+GO
+-- Users transferred from one branch to another (bUserTransferMst; dUserTransferMst numbers Auto).
+CREATE TABLE UserTransferMst (
+  Auto int NOT NULL,
+  BranchCode int,
+  UserCode int NOT NULL,
+  AlphaCode varchar(20),
+  ToBranchCode int,
+  TrfOpr int,
+  TrfSpr int,
+  TrfDate datetime,
+  Status smallint,
+  AcceptOpr int,
+  AcceptDate datetime,
+  PRIMARY KEY (Auto, UserCode)
+)
+GO
+-- A record of the terminals master being cut down (dTerminals.UploadTerminalMst inserts by position: when, count after, count before, operator, the statement).
+CREATE TABLE TerminalBackupDtl (
+  BackupDate datetime,
+  CountAfter int,
+  CountBefore int,
+  Opr int,
+  SQLText varchar(4000)
+)
+GO
+-- Silent interest waived on an account, logged with who did it (dAccessLog; the server numbers Auto).
+CREATE TABLE SilentInterestWaiveHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  InterestInd7 money,
+  PenalInterestInd7 money,
+  DrInterestApplDate datetime,
+  WorkingDate datetime,
+  Entrytime datetime,
+  Opr int,
+  EntryNode int,
+  ClientIP varchar(50),
+  MacAuto int,
+  AppServerName varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO

@@ -1354,3 +1354,28 @@ CREATE TABLE ManagerReportMapping (
   AcNo numeric(18,0)
 )
 GO
+-- Vouchers parked in suspense by a bulk upload (dCurrencyParameters.SaveSuspenseEntryDetails; the server numbers AutoNo).
+CREATE TABLE SuspenseEntryDetails (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  Trndate datetime,
+  TDBatchNumber int,
+  ScrollId int,
+  DailyAuto int,
+  AcNo numeric(18,0),
+  RefType smallint,
+  BulkUploadAuto int,
+  DepositNo smallint,
+  ImportDate datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- The other currencies received in a currency conversion, by the receipt's cashier auto (dTrnCurrencyConversion joins them).
+CREATE TABLE TrnOtherCurrencyDetails (
+  auto int,
+  TrnDate datetime,
+  BranchCode int,
+  receiptcashierauto int,
+  currencycode varchar(10)
+)
+GO

@@ -1222,3 +1222,41 @@ CREATE TABLE RetireEmployeeAc (
   EntryNode int
 )
 GO
+-- Thumb impressions of customers and account signatories (bThumbImpressions), numbered by Auto.
+CREATE TABLE ThumbImpressions (
+  Auto int NOT NULL,
+  BatchId int,
+  PrevBatchId int,
+  BranchCode int,
+  EntryType smallint,
+  CustNo int,
+  Acno numeric(18,0),
+  SignatoriesNo int,
+  UserID int,
+  Name varchar(100),
+  ThumbTextFIR text,
+  Operator int,
+  EntryTime datetime,
+  EntryNode int,
+  Authorised smallint,
+  Supervisor int,
+  AuthoNode int,
+  AuthorisedDateTime datetime,
+  Status smallint,
+  FINGERID int,
+  ThumbImage image,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Transactions made with a customer's device (fingerprint) check (dFPData inserts by position: by, branch, customer, account, for, operator, time, node).
+CREATE TABLE TransWithDeviceAccessLog (
+  TransBy varchar(50),
+  BranchCode int,
+  CustNo int,
+  AcNo numeric(18,0),
+  TransFor varchar(100),
+  Opr int,
+  EntryTime datetime,
+  NodeId int
+)
+GO

@@ -1288,3 +1288,26 @@ GO
 -- Modes of operation are a statistics master too: the reports and bStatistics take them per language.
 ALTER TABLE OperationMode ADD LangId varchar(10)
 GO
+-- TD link rows of an account taken off (dTDLink copies the TDLink row, all its columns, in TDLink's order).
+CREATE TABLE TDLinkDeActivate (
+  BranchCode int,
+  Acno numeric(18,0),
+  TDLinkAccount numeric(18,0),
+  BalanceOver money,
+  MinimunPeriod money,
+  Autorenewal smallint,
+  FDOn smallint,
+  PeriodDaysForFD smallint,
+  PeriodMonthsForFD smallint,
+  AmountForFD money,
+  FlexiOperator smallint,
+  FlexiSupervisor smallint,
+  FlexiStatus smallint,
+  IsFlexiAuthorised smallint,
+  FDRatePattern smallint,
+  IsNewFDAcOnActive tinyint,
+  MinBalForWithdrawal money,
+  TdLinkDate datetime,
+  TdDeactivateDate datetime
+)
+GO

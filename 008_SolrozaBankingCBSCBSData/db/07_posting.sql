@@ -536,3 +536,156 @@ CREATE TABLE OffLineTransactions (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+-- Transfer batches read from an ASCII file (bTrnNormalAscii), keyed by branch, batch and serial.
+CREATE TABLE TrnNormalAscii (
+  BranchCode int NOT NULL,
+  BatchId int NOT NULL,
+  PrimaryAcno numeric(18,0),
+  BatchSrNo int NOT NULL,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  CrDr int,
+  Amount money,
+  ChequeNumber int,
+  Particulars varchar(255),
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthorisationNode int,
+  Status smallint,
+  InValid int,
+  ReturnReason int,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(9,4),
+  CurrencyAmount money,
+  PRIMARY KEY (BranchCode, BatchId, BatchSrNo)
+)
+GO
+-- Vouchers approved by an officer beyond a user's passing limit (dPassingLevel), one row a voucher.
+CREATE TABLE TrnApproval (
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  ScrollId int,
+  TDBatchNumber int,
+  TrnAmount money,
+  CurrencyCode varchar(10),
+  ApprovedOpr int,
+  ApprovedNode int,
+  Status smallint,
+  ApprovedDateTime datetime
+)
+GO
+-- Documents scanned against a voucher (bTrnDocuments in bTrnImages.vb; dTrnDocuments numbers Auto), passed or rejected with it.
+CREATE TABLE TrnDocuments (
+  Auto int NOT NULL,
+  BranchCode int,
+  DailyAuto int,
+  TransactionDate datetime,
+  FileName varchar(255),
+  Description varchar(255),
+  EntryOpr int,
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryNode int,
+  Document image,
+  Status smallint,
+  Authorised smallint,
+  AuthoOpr int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  AuthoNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Photographs and identity documents of the person at a cash voucher (bTrnImages), numbered by RecNo
+-- (dTrnImages.InsertUpdateRecord).
+CREATE TABLE TrnImages (
+  Auto int,
+  TrnDate datetime,
+  BranchCode int,
+  Acno numeric(18,0),
+  personname varchar(100),
+  filename varchar(255),
+  trntime datetime,
+  BirthYear smallint,
+  NICNumber varchar(50),
+  PassportNo varchar(50),
+  RefAutoNo int,
+  NicFileName varchar(255),
+  PassportFileName varchar(255),
+  RecNo int NOT NULL,
+  PRIMARY KEY (RecNo)
+)
+GO
+-- Reward points worked out on an account's balance (bTrnPointDetails), numbered by Auto.
+CREATE TABLE TrnPointDetails (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  CalcDate datetime,
+  CrLineNo int,
+  NoOfUnits int,
+  Balance money,
+  Pointfactor int,
+  Status smallint,
+  AcType smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The purpose code and bank reference of a voucher (dTrnSpl.InsertUpdateTrnPurposeDetails).
+CREATE TABLE TrnPurposeDetails (
+  DailyAuto int,
+  TrnDate datetime,
+  TrnBranch int,
+  PurposeCode smallint,
+  BankRefNo numeric(18,0),
+  TDBatchNo int,
+  ScrollID int
+)
+GO
+-- GL/PL vouchers approved by an officer beyond a user's passing limit (dPassingLevel), one row a voucher.
+CREATE TABLE TrnApprovalForGLPL (
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  ScrollId int,
+  TDBatchNumber int,
+  TrnAmount money,
+  CurrencyCode varchar(10),
+  ApprovedOpr int,
+  ApprovedNode int,
+  Status smallint
+)
+GO
+-- Memo remarks entered against a voucher (bTrnMemoDetails), numbered by Auto.
+CREATE TABLE TrnMemoDetails (
+  Auto int NOT NULL,
+  DailyAuto int,
+  BranchCode int,
+  TrnDate datetime,
+  Remarks varchar(255),
+  Operator int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The day's vouchers counted per branch, operator and node (bDailyTransactions.WorkingSummary for the
+-- working date): branchCode, operator, entrynode and the nine counts in the order dDailytransactions
+-- builds them over a month table, here over the day's vouchers.
+CREATE VIEW workingsummaryuser AS
+  SELECT d.branchCode, d.operator, d.entrynode,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 1 AND dcc.branchcode = d.branchcode) AS crcash,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 2 AND dcc.branchcode = d.branchcode) AS crclg,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 3 AND dcc.branchcode = d.branchcode) AS crtrans,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr IN (1, 2, 3) AND dcc.branchcode = d.branchcode) AS TotalCredit,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 4 AND dcc.branchcode = d.branchcode) AS drcash,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 5 AND dcc.branchcode = d.branchcode) AS drclg,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr = 6 AND dcc.branchcode = d.branchcode) AS drtrans,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.crdr IN (4, 5, 6) AND dcc.branchcode = d.branchcode) AS TotalDebit,
+  (SELECT count(dcc.auto) FROM DailyTransactions dcc WHERE dcc.operator = d.operator AND dcc.entrynode = d.entrynode AND dcc.branchcode = d.branchcode) AS Total
+  FROM DailyTransactions d
+  WHERE d.entrynode IS NOT NULL AND d.operator IS NOT NULL
+  GROUP BY d.branchcode, d.operator, d.entrynode
+GO

@@ -162,3 +162,73 @@ CREATE TABLE RobberyTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- A teller's cash limits (bTellerCashLimit), one row a user.
+CREATE TABLE TellerCashLimit (
+  UserCode int NOT NULL,
+  MinTellerLimit money,
+  MaxTellerLimit money,
+  ExtraApproveLimit money,
+  Status smallint,
+  PRIMARY KEY (UserCode)
+)
+GO
+-- Notes and coins of a cash voucher by token (bTrnCashDetails), keyed by auto, date and branch.
+CREATE TABLE Trncashdetails (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  CashierNumber smallint,
+  CashierID smallint,
+  TokenID varchar(20),
+  C1000 int,
+  C500 int,
+  C100 int,
+  C50 int,
+  C20 int,
+  C10 int,
+  C5 int,
+  C2 int,
+  C1 int,
+  Coins int,
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
+-- Teller entries reversed (bTrnTellerReversals), numbered by auto.
+CREATE TABLE TrnTellerReversals (
+  branchcode int,
+  trndate datetime,
+  cashierauto int,
+  dailyauto int,
+  amount money,
+  particulars varchar(255),
+  status smallint,
+  authorised smallint,
+  operator int,
+  supervisor int,
+  entrynode int,
+  authonode int,
+  auto int NOT NULL,
+  PRIMARY KEY (auto)
+)
+GO
+-- Foreign currency exchanged at the counter with the customer's identity (bTrnCashierExchange), numbered by Auto.
+CREATE TABLE TrnCashierExchange (
+  Auto int NOT NULL,
+  CashierAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  Amount money,
+  Name varchar(100),
+  IdentityNo varchar(50),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  PinCode varchar(20),
+  City varchar(50),
+  Country varchar(50),
+  Particulars varchar(255),
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -279,3 +279,13 @@ CREATE TABLE ReturnInwardChqTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Cheques printed from the system for an account (dChqDetails reads and marks them used).
+CREATE TABLE VirtualChequeBook (
+  auto int,
+  acno numeric(18,0),
+  chequenumber int,
+  amount money,
+  printdate datetime,
+  status smallint
+)
+GO

@@ -611,3 +611,123 @@ CREATE TABLE PayOrderReleaseMarking (
   InstrumentNumber int
 )
 GO
+-- Pay orders issued in a batch out of cash received to a GL head (dTrnMultiplePayOrder), numbered by AutoNo.
+CREATE TABLE TrnMultiplePayOrders (
+  AutoNo int NOT NULL,
+  BatchAuto int,
+  DailyAuto int,
+  TrnDate datetime,
+  BranchCode int,
+  POAcNo numeric(18,0),
+  Favouring varchar(100),
+  RemitterName varchar(100),
+  Amount money,
+  Commission money,
+  Exchange money,
+  SubTrcode varchar(10),
+  isforconstituentBank smallint,
+  remConstituentBankCode int,
+  remconstituentbranchcode int,
+  rembranchcode int,
+  DDPODailyAuto int,
+  Opr int,
+  EntryNode int,
+  Spr int,
+  AuthoNode int,
+  Status smallint,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Western Union money transfers paid or sent (bWesternUnionTrn), numbered by Auto.
+CREATE TABLE WesternUnionTrn (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  CrDr int,
+  Amount money,
+  Particulars varchar(255),
+  RefDailyAuto int,
+  RefCashierAuto int,
+  IWNO varchar(30),
+  OWNO varchar(30),
+  MCTNNO varchar(30),
+  RemmiterName varchar(100),
+  BenfName varchar(100),
+  Opr int,
+  Spr int,
+  Authorised int,
+  Status int,
+  VoucherBrCode int,
+  IDDocType varchar(50),
+  IDRefNo varchar(50),
+  IDProof smallint,
+  BenfCode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- File types and sizes allowed for upload per process (dFileUploadValidationControl inserts by position).
+CREATE TABLE ValidExtension (
+  ProcessType smallint,
+  Extension varchar(20),
+  Size int
+)
+GO
+-- Parties an account may pay or be paid by through an external file (bThirdPartyMapping), numbered by Auto.
+CREATE TABLE ThirdPartyMapping (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  PartyName varchar(100),
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Beneficiaries of travellers' cheques (bTCBeneficiaryMaster), by code.
+CREATE TABLE TCBeneficiaryMaster (
+  BranchCode int,
+  Code int NOT NULL,
+  Title varchar(20),
+  FirstName varchar(100),
+  MiddleName varchar(100),
+  LastName varchar(100),
+  FatherName varchar(100),
+  GrandFatherName varchar(100),
+  Sex varchar(10),
+  Nationality int,
+  Passportno varchar(30),
+  PassportIssuePlace varchar(50),
+  PassportIssueDate datetime,
+  PassportExpiryDate datetime,
+  EmployerName varchar(100),
+  ResAddress1 varchar(255),
+  ResAddress2 varchar(255),
+  ResAddress3 varchar(255),
+  ResCity varchar(50),
+  ResCityCode int,
+  ResPhone1 varchar(30),
+  ResPhone2 varchar(30),
+  OffPhone1 varchar(30),
+  OffPhone2 varchar(30),
+  CellPhone varchar(30),
+  Fax varchar(30),
+  Email varchar(100),
+  Status int,
+  Opr int,
+  PRIMARY KEY (Code)
+)
+GO
+-- Signature, photograph and proofs of a travellers' cheque beneficiary (bTCBeneficiarySignatures), numbered by AutoNo.
+CREATE TABLE TCBeneficiarySignatures (
+  AutoNo int NOT NULL,
+  BeneficiaryCode int,
+  Sign image,
+  Photo image,
+  Proof1 image,
+  Proof2 image,
+  ThumbTextFIR text,
+  status smallint,
+  Authorised smallint,
+  PrevAutoNo int,
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -133,3 +133,45 @@ CREATE TABLE RepoRate (
   PRIMARY KEY (PLRNo, StartingDate)
 )
 GO
+-- Debit and penal interest applied to an account to be recovered (bIntApply inserts, bSimpleInterestMaster in clsSimpleInterestMaster.vb reads and saves).
+CREATE TABLE SimpleInterestMaster (
+  Auto int,
+  Acno numeric(18,0),
+  IntApplyDate datetime,
+  IntNature smallint,
+  Amount money,
+  EffDate datetime,
+  AmountRec money,
+  LastDtRec datetime,
+  ReveseAmount money,
+  ReveseDate datetime,
+  WaiveAmount money,
+  WaiveDate datetime,
+  NetAmount money,
+  Particular varchar(255),
+  Status smallint,
+  NpaDate datetime,
+  Npastatus int
+)
+GO
+-- Temporary overdraft rules per account type (bTODEntryParameter).
+CREATE TABLE TODEntryParameter (
+  AutoNo int NOT NULL,
+  TODAllowedUpToTotLimit money,
+  TotalLimitPer decimal(9,4),
+  MaxTodAllowedInMonth int,
+  ACBASETYPE smallint,
+  ACTYPE smallint,
+  MidDays int,
+  MaxDays int,
+  PeriodBtwTwoTOD int,
+  TODNotallowedFromMth int,
+  TODNotAllowedToMth int,
+  PeriodAfterAcOpen int,
+  ToddaysUpto smallint,
+  TODrateUPto decimal(9,4),
+  TodDaysAbove smallint,
+  TODRateAbove decimal(9,4),
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -126,3 +126,57 @@ CREATE TABLE RiskCategoryHistory (
   PRIMARY KEY (AutoNo)
 )
 GO
+-- Transactions marked suspicious (bSuspiciousCustomer.GenerateSuspiciousTransaction through
+-- bTrnSuspiciousDetails), one row a voucher: keyed by its date, branch and auto as dTrnSuspiciousDetails reads them.
+CREATE TABLE TrnSuspiciousDetails (
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  CrDrInd smallint,
+  Amount money,
+  SuspiciousCode smallint,
+  Status smallint,
+  IsExported tinyint,
+  ExportDate datetime,
+  MarkOpr int,
+  MarkNode int,
+  MarkTime datetime,
+  UnMarkOpr int,
+  UnMarkNode int,
+  UnMarkTime datetime,
+  Authorised smallint,
+  Supervisor int,
+  AuthoNode int,
+  isFromtrn smallint,
+  PRIMARY KEY (TrnDate, BranchCode, Auto)
+)
+GO
+-- Reasons a transaction is suspicious, one row per code and language (a statistics list of dStatistics).
+CREATE TABLE SuspiciousTypes (
+  Code smallint NOT NULL,
+  LangID varchar(20) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangID)
+)
+GO
+-- The SMS gateway account circulars go out through (dStatementByEmail reads row Auto 1).
+CREATE TABLE URLSMSParameters (
+  Auto int NOT NULL,
+  OwnerName varchar(100),
+  APIUserID varchar(100),
+  APIPassword varchar(100),
+  OwnerNamePromo varchar(100),
+  APIUserIDPromo varchar(100),
+  APIPasswordPromo varchar(100),
+  EntryOpr int,
+  EntryDate datetime,
+  EntryNode int,
+  LastCorrOpr int,
+  LastCorrDate datetime,
+  LastCorrNode int,
+  UserID varchar(100),
+  UPassword varchar(100),
+  PRIMARY KEY (Auto)
+)
+GO

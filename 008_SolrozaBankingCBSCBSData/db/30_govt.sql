@@ -324,3 +324,86 @@ CREATE TABLE RACodeMaster (
   Subhead int
 )
 GO
+-- Government receipts (taxes, challans) taken with a voucher (bTrnGovernment), keyed by auto, date and branch.
+CREATE TABLE TrnGovernment (
+  Auto int NOT NULL,
+  TrnDate datetime NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  Head smallint,
+  SubHead smallint,
+  PartyName varchar(100),
+  RefNo varchar(50),
+  RefDescr varchar(255),
+  TaxPeriodFrom datetime,
+  TaxPeriodTo datetime,
+  ChallanNo smallint,
+  Valid smallint,
+  PanNo varchar(20),
+  TANNo varchar(20),
+  RegNumber varchar(50),
+  Location varchar(100),
+  PRIMARY KEY (Auto, TrnDate, BranchCode)
+)
+GO
+-- Payments to parties with their TDS and service tax (bTrnOthPayment), one row a voucher (date, voucher number, branch).
+CREATE TABLE Trnothpayment (
+  BranchCode int NOT NULL,
+  DailyTrnNo int NOT NULL,
+  TrnDate datetime NOT NULL,
+  PaymentAmount money,
+  PartyName varchar(100),
+  PanNo varchar(20),
+  SectionNo varchar(20),
+  Particulars varchar(255),
+  PaymentDate datetime,
+  PaymentBank varchar(100),
+  PaymentBranch varchar(100),
+  PaymentOpr int,
+  PaymentSup int,
+  PaymentRemarks varchar(255),
+  TDSAmount money,
+  PaymentMode smallint,
+  DailyAuto int,
+  TDSTaxPatternNo smallint,
+  Status int,
+  STaxPatternNo smallint,
+  STAXAmount money,
+  VendorCode int,
+  PartyAcno numeric(18,0),
+  TaxPayAcno numeric(18,0),
+  PRIMARY KEY (BranchCode, DailyTrnNo, TrnDate)
+)
+GO
+-- Haj pilgrims' payments taken with a voucher (bHajTransaction; dHajTransaction numbers Auto).
+CREATE TABLE TrnHajTransactions (
+  Auto int NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  Particulars varchar(255),
+  Operator int,
+  Supervisor int,
+  RefDailyAutoNo int,
+  Status smallint,
+  PilgrimName varchar(100),
+  PilgrimFName varchar(100),
+  Province varchar(50),
+  MinistrySrNo varchar(50),
+  Amount money,
+  BankFee money,
+  TotalAmount money,
+  CurrencyCode varchar(10),
+  HajType varchar(20),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Taxes paid through internet banking with the GL head they are credited to (dTaxLocation, dIBTaxPayment).
+CREATE TABLE TaxMaster (
+  Code int NOT NULL,
+  TaxName varchar(100),
+  GLAccountNo numeric(18,0),
+  IBApplicable smallint,
+  PRIMARY KEY (Code)
+)
+GO
