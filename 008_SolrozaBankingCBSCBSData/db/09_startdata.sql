@@ -1013,3 +1013,9 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (612, 9, 'EntrySup', 0, 'EntrySup', 'CashierAccounts', 2),
   (612, 10, 'Authorised', 0, 'Authorised', 'CashierAccounts', 2)
 GO
+-- Account status names the statements and account look-ups print beside Accounts.Status (no class
+-- keeps them): 0 an open account, 9 a closed one, the two statuses the code's own SQL names.
+INSERT INTO AccountStatus (Code, Descr, LangId) VALUES
+  (0, 'OPEN', 'EN-US'),
+  (9, 'CLOSED', 'EN-US')
+GO
