@@ -867,11 +867,11 @@ GO
 -- authorised and active, each with its own number series.
 INSERT INTO CustomerTypeControl (BranchCode, BaseType, Description, SeriesFrom, CurrentSeriesNo, SeriesTo, CreateDate,
   Authorised, Operator, Supervisor, IsActive, InoperativePeriod, IsForMobile, checkdigitreq, IsHUF)
-VALUES (1, 5, 'INDIVIDUAL', 1, 0, 499999, '20261214', 1, 1, 1, 1, 0, 0, 0, 0)
+VALUES (1001, 5, 'INDIVIDUAL', 1, 0, 499999, '20261214', 1, 1, 1, 1, 0, 0, 0, 0)
 GO
 INSERT INTO CustomerTypeControl (BranchCode, BaseType, Description, SeriesFrom, CurrentSeriesNo, SeriesTo, CreateDate,
   Authorised, Operator, Supervisor, IsActive, InoperativePeriod, IsForMobile, checkdigitreq, IsHUF)
-VALUES (1, 6, 'CORPORATE', 500000, 0, 999999, '20261214', 1, 1, 1, 1, 0, 0, 0, 0)
+VALUES (1001, 6, 'CORPORATE', 500000, 0, 999999, '20261214', 1, 1, 1, 1, 0, 0, 0, 0)
 GO
 -- One mobile provider for CellProvider1/2 and CustCellDetails.ProviderId.
 INSERT INTO CellProviderMaster (Code, Descr) VALUES (1, 'MOBILE PROVIDER')

@@ -7,12 +7,47 @@ INSERT INTO BankParameters (BankNature, WorkingDate, SystemLock, OfflineMode, Ba
   QuarterEndingDate, HalfYearEndingDate, TDCashLimit, TotalLimitForSanction, StaticTerminals, SeniorCitizenAge, DEStatus)
 VALUES (25, '20261214', 0, 0, 'INR', '20270331', '20261231', '20270331', 0, 0, 0, 60, 0)
 GO
--- Branch 1, working on 14-Dec-2026, not locked, not in maintenance, posting allowed.
+-- Branch 1001, working on 14-Dec-2026, not locked, not in maintenance, posting allowed: the code reads
+-- an account number as 13 digits, the branch code first (BusinessCommon.gBranchCode), so a branch
+-- code has four digits (its accounts are branch * 10^9 + type * 10^6 + serial).
 INSERT INTO BranchMaster (Code, Name, AlphaCode, Address1, City, CityCode, StateCode, State, RegionCode, WorkingDate,
   LastTrnDate, SystemLock, MaintainanceMode, CurrencyCode, CoreBankingStatus, AllowPostingAtHO, AllowPostingAtBranch,
   WANConnected, HODesignatedStatus, Holiday)
-VALUES (1, 'MAIN BRANCH', 'MAIN', 'MAIN ROAD', 'MUMBAI', 1, 'MH', 'MAHARASHTRA', 1, '20261214',
+VALUES (1001, 'MAIN BRANCH', 'MAIN', 'MAIN ROAD', 'MUMBAI', 1, 'MH', 'MAHARASHTRA', 1, '20261214',
   '20261211', 0, 0, 'INR', 1, 1, 1, 0, 0, 0)
+GO
+-- The head office, branch 9999 (branch type 10, BranchTypeEnum.HeadOffice): the bank-wide masters log
+-- their changes under it and date them by its working date (FetchWorkingDate(9999)); branch 0 reads as it.
+INSERT INTO BranchMaster (Code, Name, AlphaCode, Address1, City, CityCode, StateCode, State, RegionCode, WorkingDate,
+  LastTrnDate, SystemLock, MaintainanceMode, CurrencyCode, CoreBankingStatus, AllowPostingAtHO, AllowPostingAtBranch,
+  WANConnected, HODesignatedStatus, Holiday, BrType)
+VALUES (9999, 'HEAD OFFICE', 'HO', 'MAIN ROAD', 'MUMBAI', 1, 'MH', 'MAHARASHTRA', 1, '20261214',
+  '20261211', 0, 0, 'INR', 1, 1, 1, 0, 0, 0, 10)
+GO
+-- The GL heads (type 1) the seeded account types name, entered as the chart screens enter a head: its
+-- account with its codes and master, its GL row and the copy of the starting branch (the code keeps no
+-- copy for 9999; a branch entered later copies every GL row). 9999001005001 is the savings type's
+-- (10) control head, which takes the SB side of its vouchers (trial balance); 9999001001602/603 are the
+-- interest payable / paid heads of the FD type 20 (16_deposits.sql).
+INSERT INTO Accounts (BranchCode, AcNo, AcType, BaseType, Name, OpeningDate, Status, OpeningBalance, Authorised, ProcessOver,
+  AllowAccessFromOtherBranch, CurrencyCode, BalanceVisibleLevel) VALUES
+  (1001, 9999001005001, 1, 1, 'SAVINGS BANK DEPOSITS', '20261214', 0, 0, 0, 1, 1, 'INR', '0'),
+  (1001, 9999001001602, 1, 1, 'FD INTEREST PAYABLE', '20261214', 0, 0, 0, 1, 1, 'INR', '0'),
+  (1001, 9999001001603, 1, 1, 'FD INTEREST PAID', '20261214', 0, 0, 0, 1, 1, 'INR', '0')
+GO
+INSERT INTO AccountCodes (Acno, BranchCode) VALUES (9999001005001, 1001), (9999001001602, 1001), (9999001001603, 1001)
+GO
+INSERT INTO AccountMaster (BranchCode, Acno, ClearBalance, PendingClg, DraftClg, FreezingAmount) VALUES
+  (1001, 9999001005001, 0, 0, 0, 0), (1001, 9999001001602, 0, 0, 0, 0), (1001, 9999001001603, 0, 0, 0, 0)
+GO
+INSERT INTO GLPL (Acno, BranchCode, PendingClg, ClearBalance, AccountNature, NilBalInd, HasSubsidiary, InterBranchAllowed,
+  FXPolicyApplicable, BasePLAccount, CheckPassingLimit, IsBudgetLimtApplicable) VALUES
+  (9999001005001, 1001, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0),
+  (9999001001602, 1001, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0),
+  (9999001001603, 1001, 0, 0, 0, 0, 0, 0, 0, 0, 0, 0)
+GO
+INSERT INTO BranchGLPL (BranchCode, Acno, OpeningBalance, ClosingBalance, AccountNature) VALUES
+  (1001, 9999001005001, 0, 0, 0), (1001, 9999001001602, 0, 0, 0), (1001, 9999001001603, 0, 0, 0)
 GO
 INSERT INTO States (Code, Name, ShortName, Countrycode) VALUES (1, 'MAHARASHTRA', 'MH', 1)
 GO
@@ -59,7 +94,7 @@ INSERT INTO RunningNumbers (Name, Value) VALUES
   ('VIRTUALCHEQUENO', 0),
   ('RECPAYNO', 0)
 GO
--- User admin, branch 1, authorised, not disabled, password due 31-Dec-2027.
+-- User admin, branch 1001, authorised, not disabled, password due 31-Dec-2027.
 -- Password is for 'Admin@123': Encrypt3Des('Admin@123', swCBS), the form the Password property stores for
 -- users created through bUsers.InsertUpdateRecord and DoLogin compares with under the client's
 -- CBSPasswordType=2 (cbs_vb). Without that setting (cbs_net) DoLogin would compare
@@ -67,7 +102,7 @@ GO
 INSERT INTO Users (Code, AlphaCode, BranchCode, Password, Name, Designation, IdentityNumber, CreationDate, DueDate,
   ChangeFrequency, LogOutTime, Indicator, MultipleLogin, PassingLevel, Node, LoggedIn, Authorised, CurrencyCode,
   AcInputAllow, BalViewOnEntry, BalViewOnAutho, BalViewOnEnq, ReportRights, HODCode)
-VALUES (1, 'admin', 1, '12B17638D5667D481DF34879C772978D', 'ADMINISTRATOR', 'ADMINISTRATOR', '1', '20261214', '20271231',
+VALUES (1, 'admin', 1001, '12B17638D5667D481DF34879C772978D', 'ADMINISTRATOR', 'ADMINISTRATOR', '1', '20261214', '20271231',
   30, 0, 0, 1, 9, 0, 0, 1, 'INR', 1, 1, 1, 1, 1, 0)
 GO
 -- Table catalogue as dChangeHistory.GenerateTableFieldsList writes it (Users = 175 is also what

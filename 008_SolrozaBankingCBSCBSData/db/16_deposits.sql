@@ -79,7 +79,7 @@ GO
 -- Starting row: the FD account type the code only reads (no class inserts an AccountType row): type 20,
 -- BaseType 6 (term deposit, as the code compares it), scheme nature F (fixed: the interest run reads it), 1 to 120 months, amounts in
 -- multiples of 100; non-cumulative (2: the interest run provisions it), its provision credited to the interest
--- payable head 9999001001602 against the interest paid head 9999001001603 (heads the J16 test opens).
+-- payable head 9999001001602 against the interest paid head 9999001001603 (heads of 09_startdata.sql).
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, SchemeNature, DepositPeriodUnit, MinimumPeriod, MaximumPeriod,
   MinimumAmount, MaximumAmount, MultipleOfAmount, CalculateMaturityAmount, CummulativeNoncummulative, InterestPayableAccount, InterestPaidAccount) VALUES
   (20, 'INR', 6, 'FIXED DEPOSIT', 'FD', 'F', 'M', 1, 120, 1000, 10000000, 100, 1, 2, 9999001001602, 9999001001603)

@@ -21,7 +21,7 @@ Public Class AccountJobTests
     End Sub
 
     Private Shared Sub MakerCheckerScenario()
-        Dim ac As bAccounts = OpenSb(NewCustomer(1, "MEERA DAS", customerType:=1), "MEERA DAS", 0)
+        Dim ac As bAccounts = OpenSb(NewCustomer(1001, "MEERA DAS", customerType:=1), "MEERA DAS", 0)
         Dim pass As New bAccounts With {.Supervisor = 1, .AuthoNode = 3}
         Assert.False(pass.Pass(ac.AcNo))
         Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0073") & "|", pass.ErrorStr)
@@ -29,7 +29,7 @@ Public Class AccountJobTests
         Assert.True(check.GetRecord(ac.AcNo))
         Assert.Equal(1S, check.Authorised)
         ' Nor does it take a lien before it is passed.
-        Dim lien As New bLien With {.BranchCode = 1, .AcNo = ac.AcNo, .Amount = 100D}
+        Dim lien As New bLien With {.BranchCode = 1001, .AcNo = ac.AcNo, .Amount = 100D}
         Assert.False(lien.IsValid())
         Assert.Equal(lien.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1008") & "|", lien.ErrorStr)
     End Sub
@@ -38,14 +38,14 @@ Public Class AccountJobTests
     Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        Dim last As Long = ac.GetLastAccountNo(1001, 10)
+        ac.AcNo = If(last = 0, 1001010000001L, last + 1)
+        ac.BranchCode = 1001 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
         ac.CustomerNumber = custNo : ac.Name = name
         ac.OpeningDate = #12/14/2026# : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
         ac.AccountMaster.Joint = If(jointCustNo = 0, 0S, 1S)
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1001
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         If jointCustNo <> 0 Then
             ac.JointNames.Add(1, ac.AcNo, "JOINT HOLDER", #1/1/1980#, 0, jointCustNo, 0)
@@ -60,8 +60,8 @@ Public Class AccountJobTests
     End Function
 
     Private Shared Sub AccountScenario()
-        Dim cust As Integer = NewCustomer(1, "ASHA RAO", customerType:=1)
-        Dim joint As Integer = NewCustomer(1, "RAVI RAO", customerType:=1)
+        Dim cust As Integer = NewCustomer(1001, "ASHA RAO", customerType:=1)
+        Dim joint As Integer = NewCustomer(1001, "RAVI RAO", customerType:=1)
         Dim supervisor As Integer = Checker()
 
         Dim first As bAccounts = OpenSb(cust, "ASHA RAO", joint)
@@ -86,7 +86,7 @@ Public Class AccountJobTests
 
         ' A freeze of 500 on the second account, entered by admin and passed by the checker.
         Dim freeze As New bAccountFreez With {.AcNo = CLng(second.AcNo), .FreezingInd = 1, .FreezingAmount = 500D,
-            .FreezDate = #12/14/2026#, .FreezReason = "COURT ORDER", .FreezOperator = 1, .FreezEntryNode = 3, .Freezbranchcode = 1,
+            .FreezDate = #12/14/2026#, .FreezReason = "COURT ORDER", .FreezOperator = 1, .FreezEntryNode = 3, .Freezbranchcode = 1001,
             .Status = EnumClass.AcFreezEnum.FreezeAc}
         Assert.True(freeze.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(freeze.PassRejectFreez(EnumClass.TransactionPassRejectEnum.Pass, freeze.Auto, supervisor, 3), freeze.ErrorStr)
@@ -102,32 +102,32 @@ Public Class AccountJobTests
 
         ' 1000 credited (Dr GL head / Cr SB, one transfer batch, passed); a lien of 400 passed holds it.
         Credit(first.AcNo, 1000D)
-        Dim lien As New bLien With {.BranchCode = 1, .AcNo = first.AcNo, .Amount = 400D, .Remark = "LOAN 7", .NotingOpr = 1}
+        Dim lien As New bLien With {.BranchCode = 1001, .AcNo = first.AcNo, .Amount = 400D, .Remark = "LOAN 7", .NotingOpr = 1}
         Assert.True(lien.IsValid(), lien.ErrorStr)
         Assert.True(lien.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim lienPass As New bLien With {.NotingSpr = supervisor}
-        Assert.True(lienPass.Pass(1, lien.Auto_Renamed, EnumClass.AuthoIDEnum.ModifyAutho), lienPass.ErrorStr)
+        Assert.True(lienPass.Pass(1001, lien.Auto_Renamed, EnumClass.AuthoIDEnum.ModifyAutho), lienPass.ErrorStr)
         Dim liened As New bAccounts
         Assert.True(liened.GetRecord(first.AcNo))
         Assert.Equal(1000D, liened.AccountMaster.ClearBalance)
         Assert.Equal(400D, liened.AccountMaster.FreezingAmount)
-        Dim over As New bLien With {.BranchCode = 1, .AcNo = first.AcNo, .Amount = 700D}
+        Dim over As New bLien With {.BranchCode = 1001, .AcNo = first.AcNo, .Amount = 700D}
         Assert.False(over.IsValid())
         Assert.Equal(over.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1014") & "|", over.ErrorStr)
 
         ' A cheque book of 10 leaves; leaves 2 and 3 stopped and the stop passed.
-        Dim book As New bChequeBook With {.BranchCode = 1, .Acno = first.AcNo, .ChequeAlpha = "SB", .ChequeNumber = 101, .Pages = 10,
+        Dim book As New bChequeBook With {.BranchCode = 1001, .Acno = first.AcNo, .ChequeAlpha = "SB", .ChequeNumber = 101, .Pages = 10,
             .IssuedDate = #12/14/2026#, .IssuedOperator = 1, .IssuedSupervisor = supervisor, .Authorised = 1}
         Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), book.ErrorStr)
-        Dim stopPay As New bStopPayment With {.IsStopReversal = EnumClass.StopReversalEnum.StopPayment, .BranchCode = 1, .Acno = first.AcNo,
+        Dim stopPay As New bStopPayment With {.IsStopReversal = EnumClass.StopReversalEnum.StopPayment, .BranchCode = 1001, .Acno = first.AcNo,
             .ChequeAlpha = "SB", .ChequeNumber = 102, .Pages = 2, .InstructionDate = #12/14/2026#, .Amount = 250D, .Favouring = "LOST", .Operator_Renamed = 1}
         Assert.True(stopPay.IsValid(), stopPay.ErrorStr)
         Assert.True(stopPay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), stopPay.ErrorStr)
         Dim stopPass As New bStopPayment With {.IsStopReversal = EnumClass.StopReversalEnum.StopPayment, .AutoNo = stopPay.AutoNo, .Supervisor = supervisor}
-        Assert.True(stopPass.Pass(1), stopPass.ErrorStr)
-        Assert.True(book.GetRecord(1, first.AcNo, "SB", "101", 10))
+        Assert.True(stopPass.Pass(1001), stopPass.ErrorStr)
+        Assert.True(book.GetRecord(1001, first.AcNo, "SB", "101", 10))
         Assert.Equal("0220000000", book.PaidInd)
-        Assert.True(stopPass.GetRecordByAuto(1, stopPay.AutoNo))
+        Assert.True(stopPass.GetRecordByAuto(1001, stopPay.AutoNo))
         Assert.Equal(CShort(EnumClass.AuthorisedEnum.Authorised), stopPass.Authorised)
 
         ' The account master's operating memo changed, with the old and new memo in the change history.
@@ -140,7 +140,7 @@ Public Class AccountJobTests
         Dim memo As New bAccountMaster
         Assert.True(memo.GetRecord(first.AcNo))
         Assert.Equal("EITHER OR SURVIVOR", memo.SignatoriesMemo)
-        Dim hist As DataTable = New bChangeHistory().GetListByBatchId(master.iCorrectionBatchID, 1)
+        Dim hist As DataTable = New bChangeHistory().GetListByBatchId(master.iCorrectionBatchID, 1001)
         Assert.Equal(1, hist.Rows.Count)
         Assert.Equal("EITHER OR SURVIVOR", hist.Rows(0)("NewValue"))
     End Sub
@@ -153,17 +153,15 @@ Public Class AccountJobTests
         OpenHead(head, "J06 TRANSFER DEBITS")
         SetPassingLimit(9, 100000D)
 
-        Dim dr As bDailyTransactions = Voucher(1, head, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J06 TRANSFER")
+        Dim dr As bDailyTransactions = Voucher(1001, head, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J06 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(1, acno, EnumClass.TransactionNatureEnum.Credit, amount, "J06 TRANSFER")
+        Dim cr As bDailyTransactions = Voucher(1001, acno, EnumClass.TransactionNatureEnum.Credit, amount, "J06 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
-        ' Not cr.IsValid(): gBranchCode reads a branch only from 13 digits, so the voucher check takes
-        ' branch 1's accounts (1010000001...) for another branch's and asks for inter-branch heads.
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
     End Sub
 
 End Class

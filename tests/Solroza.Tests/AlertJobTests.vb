@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J29 alerts, AML and suspicious customers, run as the client runs it on the SQL Server stand-in
-' (branch 1 working on 14-Dec-2026): the alert type for large transfer credits with the addresses it
+' (branch 1001 working on 14-Dec-2026): the alert type for large transfer credits with the addresses it
 ' goes to (entered once); two customers marked suspicious, listed for authorisation and passed, after
 ' which the customer master carries the mark, and an e-mail alert of the large credit goes to the
 ' alert type's address (written, listed as pending, marked sent); the risk review amounts for one base
@@ -36,10 +36,10 @@ Public Class AlertJobTests
         For Each name As String In {"RAVI KAPOOR", "SUNITA MEHRA"}
             Dim no As Integer = New dCustomer().GetNextCustomerNo()
             Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
-                .BranchCode = 1, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
+                .BranchCode = 1001, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}
             Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
-            Dim mark As New bSuspiciousCustomer With {.Custno = no, .branchcode = 1, .OperatorID = 1, .EntryDate = WorkingDate,
+            Dim mark As New bSuspiciousCustomer With {.Custno = no, .branchcode = 1001, .OperatorID = 1, .EntryDate = WorkingDate,
                 .SuspDate = WorkingDate, .Remarks = "CASH DEPOSITS BELOW REPORTING LIMIT", .markind = 1}
             Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.False(mark.IsSuspiciousCustomer(no))
@@ -61,14 +61,14 @@ Public Class AlertJobTests
             Assert.Null(alert.GetPendingAlerts(EnumClass.AlertTypesEnum.EmailAlert, no, 0))
         Next
 
-        Dim pending As DataTable = New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1, 1, checker)
+        Dim pending As DataTable = New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1001, 1, checker)
         For Each autoid As Integer In marks
             Assert.Single(pending.Select("autoid=" & autoid))
             Dim pass As New bSuspiciousCustomer
-            Assert.True(pass.PassRejectForEntry(EnumClass.TransactionPassRejectEnum.Pass, checker, autoid, 1))
+            Assert.True(pass.PassRejectForEntry(EnumClass.TransactionPassRejectEnum.Pass, checker, autoid, 1001))
             Assert.True(pass.IsSuspiciousCustomer(pass.Custno))
         Next
-        Assert.Empty(New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1, 1, checker).Select("autoid in (" & String.Join(",", marks) & ")"))
+        Assert.Empty(New bSuspiciousCustomer().GetListForSuspEntryAuthorisation(1001, 1, checker).Select("autoid in (" & String.Join(",", marks) & ")"))
 
         ' Risk review amounts for INR accounts of one base type, read back as entered.
         Dim risk As New bRiskCategoryParameters

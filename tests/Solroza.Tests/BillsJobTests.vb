@@ -112,8 +112,8 @@ Public Class BillsJobTests
         Client.Run(AddressOf RealiseScenario)
     End Sub
 
-    ' An outward bill (base 5, FLocal) of 20000 with 150 commission, sent to branch 1 for collection,
-    ' lodged, verified and despatched; the proceeds received from branch 1 (a receive batch) and the batch
+    ' An outward bill (base 5, FLocal) of 20000 with 150 commission, sent to branch 1001 for collection,
+    ' lodged, verified and despatched; the proceeds received from branch 1001 (a receive batch) and the batch
     ' realised: the drawer gets 20000 less the commission, the commission goes to the income head and the
     ' bill is realised. A batch whose amount differs from its bills' net total is refused.
     Private Shared Sub RealiseScenario()
@@ -125,7 +125,7 @@ Public Class BillsJobTests
         Dim yr As Short = Year(CDate(params.YearEndDate))
         Dim acno As Double = OpenAccountAt(Br, "J22 DRAWER FOUR")
         Dim bill As bobc = NewBill(control.Code, acno, 20000D)
-        bill.Commission = 150D : bill.sendbankcode = 999998 : bill.sendbranchcode = 1
+        bill.Commission = 150D : bill.sendbankcode = 999998 : bill.sendbranchcode = 1001
         Assert.True(bill.IsValid(), bill.ErrorStr)
         Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
         For Each op In {EnumClass.EnOBCOperationType.Verfication, EnumClass.EnOBCOperationType.Despatch}
@@ -159,10 +159,10 @@ Public Class BillsJobTests
         Assert.Equal(CInt(EnumClass.OBCStatus.OBCStatusRealised), CInt(done.Rows(0)("status")))
     End Sub
 
-    ' The receive screen: proceeds of one bill collected by branch 1, advised today.
+    ' The receive screen: proceeds of one bill collected by branch 1001, advised today.
     Private Shared Function NewReceipt(ByVal control As bBillsControl, ByVal number As Integer, ByVal year As Short, ByVal amount As Decimal) As bOCCOBCReceive
         Dim rec As New bOCCOBCReceive With {.OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveAdd, .BranchCode = Br,
-            .ReceiveBy = EnumClass.OCCOBCReceiveBy.Collection, .ReceiveDate = WorkingDate, .AdviceDate = WorkingDate, .SendingBranchCode = "1",
+            .ReceiveBy = EnumClass.OCCOBCReceiveBy.Collection, .ReceiveDate = WorkingDate, .AdviceDate = WorkingDate, .SendingBranchCode = "1001",
             .ReceiveAmount = amount, .EntryNode = 3, .Operator_Renamed = 1, .Supervisor = 2}
         rec.vColRecBatch.Add(0, 0, control.BaseType, Br, control.Code, number, year, 20000D)
         Return rec

@@ -8,10 +8,9 @@ Friend Module BranchSetup
 
     Public ReadOnly WorkingDate As Date = #12/14/2026#
 
-    ' A branch entered once as a copy of branch 1, with the head office (branch 9999) and a passing
+    ' A branch entered once as a copy of branch 1001, with a passing
     ' limit for the starting admin (level 9); savings accounts may take their first entry by transfer.
     Public Sub FourDigitBranch(ByVal code As Integer, ByVal name As String)
-        CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(code, name, "B" & code)
         SetPassingLimit(9, 1000000D, code)
         FirstEntryByTransfer()

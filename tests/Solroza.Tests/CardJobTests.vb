@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
-' J28 cards and delivery channels, run as the client runs it on the SQL Server stand-in (branch 1
+' J28 cards and delivery channels, run as the client runs it on the SQL Server stand-in (branch 1001
 ' working on 14-Dec-2026): the bank-wide channel rights (entered once, other-account transfers up to
 ' 50000 at level 2); two customers with an SB account each ask for a debit card, the request is
 ' authorised, the card bureau's answer entered and passed (the card is issued); each account gets
@@ -29,11 +29,11 @@ Public Class CardJobTests
 
         For Each limit As Decimal In {20000D, 80000D}
             Dim name As String = If(limit < 50000D, "ANIL VERMA", "REKHA PILLAI")
-            Dim cust As Integer = NewCustomer(1, name)
-            Dim acno As Long = CLng(OpenAccountAt(1, name, 10, cust, checker))
+            Dim cust As Integer = NewCustomer(1001, name)
+            Dim acno As Long = CLng(OpenAccountAt(1001, name, 10, cust, checker))
 
             ' The card request, entered and authorised.
-            Dim req As New bCustomerCardRequest With {.BranchCode = 1, .CustNo = cust, .AcNo = acno, .RecordDate = WorkingDate,
+            Dim req As New bCustomerCardRequest With {.BranchCode = 1001, .CustNo = cust, .AcNo = acno, .RecordDate = WorkingDate,
                 .InstitutionNumber = Institution, .EmbossLine1 = name, .CardProdStatus = NewCard, .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
             Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate))
             req.Authorised = 1 : req.Supervisor = checker : req.AuthoNode = 3 : req.AuthorisedTime = WorkingDate
@@ -73,7 +73,7 @@ Public Class CardJobTests
 
             ' The internet-banking user and its limits on the account.
             Dim userId As String = "J28U" & cust
-            Dim ib As New bIBUserMaster With {.UserId = userId, .CustID = cust, .AcNo = CStr(acno), .BranchCode = "1", .Name = name,
+            Dim ib As New bIBUserMaster With {.UserId = userId, .CustID = cust, .AcNo = CStr(acno), .BranchCode = "1001", .Name = name,
                 .UsrType = "P", .IsActive = "1", .PrimUser = "1", .EntryOperator = 1, .EntryDateTime = WorkingDate}
             Assert.True(ib.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim lim As New bIBTrnLmtMaster With {.UserId = userId, .AcNo = CStr(acno), .TrnLimit1 = granted, .DayLimit1 = granted, .MonthLimit1 = granted * 10}

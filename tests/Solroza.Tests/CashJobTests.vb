@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J08 cash counter, run as the client runs it on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026): a teller user at a terminal, the teller's INR
+' starting data (branch 1001 working on 14-Dec-2026): a teller user at a terminal, the teller's INR
 ' account passed and the drawer opened with notes; a cash deposit of 1000 (two notes of 500) and a
 ' withdrawal of 500 (five notes of 100) on an SB account, each diverted and passed by a supervisor;
 ' the drawer's notes and totals and the account's balance read back; then a withdrawal of 200 by token
@@ -24,23 +24,23 @@ Public Class CashJobTests
         Dim terminal As Short
         Dim teller As Integer = OpenTeller("j08cash", terminal)
         Dim drawer As New bCashier With {.UserId = teller, .TellerCurrency = "INR"}
-        Assert.True(drawer.IsValidCashier(1, terminal, EnumClass.eReceiptPayment.AcToAcReceipt, False, "INR"), drawer.ErrorStr)
+        Assert.True(drawer.IsValidCashier(1001, terminal, EnumClass.eReceiptPayment.AcToAcReceipt, False, "INR"), drawer.ErrorStr)
         Assert.Equal(teller, drawer.TCashierNumber)
         Assert.Equal(TellerGL, drawer.TellerGLAcno)
         Assert.Equal("INR", drawer.CurrencyCode)
         Dim before As New bCashier
-        Assert.True(before.GetRecordByCurrCode(1, "INR", teller))
+        Assert.True(before.GetRecordByCurrCode(1001, "INR", teller))
 
-        Dim sb As Double = OpenAccountAt(1, "LATA IYER", 10, NewCustomer(1, "LATA IYER", "MS"), teller)
+        Dim sb As Double = OpenAccountAt(1001, "LATA IYER", 10, NewCustomer(1001, "LATA IYER", "MS"), teller)
         Dim dep As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcReceipt, 1000D)
         dep.C500 = 2
         dep.DivertForAutho = True
         Assert.True(dep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), dep.ErrorStr)
         Dim autho As New bCashierTransactions
-        Assert.True(autho.Pass(1, WorkingDate, dep.DailyAuto, teller, 1, 3), autho.ErrorStr)
+        Assert.True(autho.Pass(1001, WorkingDate, dep.DailyAuto, teller, 1, 3), autho.ErrorStr)
 
         Dim after As New bCashier
-        Assert.True(after.GetRecordByCurrCode(1, "INR", teller))
+        Assert.True(after.GetRecordByCurrCode(1001, "INR", teller))
         Assert.Equal(before.C500 + 2, after.C500)
         Assert.Equal(before.Credit + 1000D, after.Credit)
         Assert.Equal(before.ClosingBalance + 1000D, after.ClosingBalance)
@@ -53,9 +53,9 @@ Public Class CashJobTests
         wdl.C100 = 5
         wdl.DivertForAutho = True
         Assert.True(wdl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), wdl.ErrorStr)
-        Assert.True(New bCashierTransactions().Pass(1, WorkingDate, wdl.DailyAuto, teller, 1, 3))
+        Assert.True(New bCashierTransactions().Pass(1001, WorkingDate, wdl.DailyAuto, teller, 1, 3))
         Dim paid As New bCashier
-        Assert.True(paid.GetRecordByCurrCode(1, "INR", teller))
+        Assert.True(paid.GetRecordByCurrCode(1001, "INR", teller))
         Assert.Equal(after.C100 - 5, paid.C100)
         Assert.Equal(after.Debit + 500D, paid.Debit)
         Assert.Equal(after.ClosingBalance - 500D, paid.ClosingBalance)
@@ -65,36 +65,35 @@ Public Class CashJobTests
         ' A withdrawal of 200 by token 801: the officer's voucher, passed, holds the token until the
         ' teller pays it in two notes of 100 and frees it.
         Dim token As New bTokenMaster
-        If Not token.GetRecord(1, "801") Then
-            token = New bTokenMaster With {.BranchCode = 1, .Number = "801", .Description = "J08 TOKEN"}
+        If Not token.GetRecord(1001, "801") Then
+            token = New bTokenMaster With {.BranchCode = 1001, .Number = "801", .Description = "J08 TOKEN"}
             Assert.True(token.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), token.ErrorStr)
         End If
         Dim byToken As bDailyTransactions = Withdrawal(sb, 200D, teller, "801")
-        Assert.False(New bDailyTransactions().IsValidTokenForTrn(1, "801"))
+        Assert.False(New bDailyTransactions().IsValidTokenForTrn(1001, "801"))
         Dim officer As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(officer.PassTrn(1, byToken.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1), officer.ErrorStr)
+        Assert.True(officer.PassTrn(1001, byToken.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1), officer.ErrorStr)
         Dim pay As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcPayment, 200D)
         pay.TokenID = "801"
         pay.C100 = 2
         Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), pay.ErrorStr)
-        Assert.True(New bDailyTransactions().IsValidTokenForTrn(1, "801"))
+        Assert.True(New bDailyTransactions().IsValidTokenForTrn(1001, "801"))
         Dim tokenPaid As New bCashier
-        Assert.True(tokenPaid.GetRecordByCurrCode(1, "INR", teller))
+        Assert.True(tokenPaid.GetRecordByCurrCode(1001, "INR", teller))
         Assert.Equal(paid.C100 - 2, tokenPaid.C100)
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(300D, ac.AccountMaster.ClearBalance)
 
-        ' A withdrawal of 5000 over the 300 left is not passed: the shortfall comes first (the off-line
-        ' notes after it come from branch 1's numbers reading as another branch's).
+        ' A withdrawal of 5000 over the 300 left is not passed: the shortfall comes first.
         Dim over As bDailyTransactions = Withdrawal(sb, 5000D, teller, "")
         Dim refuse As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.False(refuse.PassTrn(1, over.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1))
+        Assert.False(refuse.PassTrn(1001, over.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1))
         Assert.StartsWith(String.Format(refuse.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "4700.00") & "|", refuse.ErrorStr)
     End Sub
 
     ' The officer's cash withdrawal voucher on the account, with the customer's token.
     Private Shared Function Withdrawal(ByVal acno As Double, ByVal amount As Decimal, ByVal teller As Integer, ByVal token As String) As bDailyTransactions
-        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = WorkingDate,
+        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = WorkingDate,
             .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.CashDebit, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.CASH,
             .VoucherType = EnumClass.VoucherTypesEnum.DebitVoucher, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE,
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J08 TOKEN", .TokenID = token,
@@ -119,7 +118,7 @@ Public Class CashJobTests
         Dim teller As Integer = OpenTeller("j08cash", terminal)
         OpenHead(UsdNostro, "J03 NOSTRO USD")
         OpenHead(InrNostro, "J03 NOSTRO INR")
-        OpenHead(UsdTellerGL, "J03 TELLER USD", 1, EnumClass.eAccountNature.ccTellerType)
+        OpenHead(UsdTellerGL, "J03 TELLER USD", 1001, EnumClass.eAccountNature.ccTellerType)
         For Each c In {New With {.Code = "USD", .Nostro = UsdNostro}, New With {.Code = "INR", .Nostro = InrNostro}}
             Dim cur As New bCurrency
             If Not cur.GetRecord(c.Code) Then
@@ -134,11 +133,11 @@ Public Class CashJobTests
             End If
         Next
         Dim ca As New bCashierAccounts
-        If Not ca.GetRecord(1, teller, "USD") Then
-            ca = New bCashierAccounts With {.BranchCode = 1, .CashierId = teller, .CurrencyCode = "USD", .TellerGLAcNo = CLng(UsdTellerGL), .EntryOpr = 1, .EntryNode = 3}
+        If Not ca.GetRecord(1001, teller, "USD") Then
+            ca = New bCashierAccounts With {.BranchCode = 1001, .CashierId = teller, .CurrencyCode = "USD", .TellerGLAcNo = CLng(UsdTellerGL), .EntryOpr = 1, .EntryNode = 3}
             Assert.True(ca.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             ca.EntrySupervisor = 1
-            Assert.True(ca.Pass(1, teller, "USD"))
+            Assert.True(ca.Pass(1001, teller, "USD"))
         End If
 
         Dim bank As New bBankParameters
@@ -149,12 +148,12 @@ Public Class CashJobTests
         Try
             Dim take As bCashierTransactions = Counter(teller, terminal, 14, "USD", 100D)
             take.C100 = 1
-            take.MyTrnCurrConvObj = New bTrnCurrencyConversion With {.BranchCode = 1, .TrnDate = WorkingDate, .Amount = 100D, .CurrencyCode = "USD",
+            take.MyTrnCurrConvObj = New bTrnCurrencyConversion With {.BranchCode = 1001, .TrnDate = WorkingDate, .Amount = 100D, .CurrencyCode = "USD",
                 .CurrencyAmount = 100D, .CurrencyRate = 83D, .ToCurrencyCode = "INR", .ToCurrencyRate = 1D, .ConvertRate = 83D, .ConvertAmount = 8300D,
                 .OperatorID = teller, .EntryNode = terminal, .Particulars = "J03 CONVERSION"}
             Assert.True(take.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), take.ErrorStr)
             Dim conv As New bTrnCurrencyConversion
-            Assert.True(conv.GetRecordByReceiptCashierAuto(take.Auto, WorkingDate, 1))
+            Assert.True(conv.GetRecordByReceiptCashierAuto(take.Auto, WorkingDate, 1001))
             Assert.Equal(8300D, conv.ConvertAmount)
             Assert.Equal(0S, conv.PaymentDone)
 
@@ -163,7 +162,7 @@ Public Class CashJobTests
             pay.MyTrnCurrConvObj = conv
             Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), pay.ErrorStr)
             Dim settled As New bTrnCurrencyConversion
-            Assert.True(settled.GetRecordByPaymentCashierAuto(pay.Auto, WorkingDate, 1))
+            Assert.True(settled.GetRecordByPaymentCashierAuto(pay.Auto, WorkingDate, 1001))
             Assert.Equal(1S, settled.PaymentDone)
             Assert.Equal(conv.AutoID, settled.AutoID)
 
@@ -171,7 +170,7 @@ Public Class CashJobTests
             For Each leg In {New With {.Cash = take, .Acno = UsdNostro, .Currency = "USD", .Amount = 100D},
                              New With {.Cash = pay, .Acno = InrNostro, .Currency = "INR", .Amount = 8300D}}
                 Dim v As New bDailyTransactions
-                Assert.True(v.GetRecord(1, WorkingDate, leg.Cash.DailyAuto, Nothing, Nothing))
+                Assert.True(v.GetRecord(1001, WorkingDate, leg.Cash.DailyAuto, Nothing, Nothing))
                 Assert.Equal(leg.Acno, v.AcNo)
                 Assert.Equal(leg.Currency, v.CurrencyCode)
                 Assert.Equal(leg.Amount, v.Amount)
@@ -188,7 +187,7 @@ Public Class CashJobTests
 
     ' A counter entry of the teller in a currency, as the client fills it for an option without an account.
     Private Shared Function Counter(ByVal teller As Integer, ByVal terminal As Short, ByVal optionId As Short, ByVal currency As String, ByVal amount As Decimal) As bCashierTransactions
-        Return New bCashierTransactions With {.BranchCode = 1, .TrnDate = WorkingDate, .CashierNumber = CShort(teller), .CashierID = CShort(teller),
+        Return New bCashierTransactions With {.BranchCode = 1001, .TrnDate = WorkingDate, .CashierNumber = CShort(teller), .CashierID = CShort(teller),
             .EntryNode = terminal, .OptionId = optionId, .Amount = amount, .CurrencyCode = currency,
             .CrDr = If(optionId = 14, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit)}
     End Function
@@ -197,39 +196,39 @@ Public Class CashJobTests
     ' and the drawer opened with 10 notes of 100; all entered once and re-used.
     Private Shared Function OpenTeller(ByVal alpha As String, ByRef terminal As Short) As Integer
         Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
+        Assert.True(branch.GetRecord(1001))
         If branch.CashierWindowOption <> EnumClass.CashierWindowEnumClass.LivewithCashReg Then
             branch.CashierWindowOption = EnumClass.CashierWindowEnumClass.LivewithCashReg
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
-        OpenHead(TellerGL, "J08 TELLER CASH", 1, EnumClass.eAccountNature.ccTellerType)
+        OpenHead(TellerGL, "J08 TELLER CASH", 1001, EnumClass.eAccountNature.ccTellerType)
 
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode(alpha) Then
-            user = New bUsers With {.AlphaCode = alpha, .Name = "J08 TELLER", .BranchCode = 1, .LogInBranch = 1,
+            user = New bUsers With {.AlphaCode = alpha, .Name = "J08 TELLER", .BranchCode = 1001, .LogInBranch = 1001,
                 .PassingLevel = 9, .CashierType = 3, .ChangeFrequency = 30, .CreatedBy = 1}
             Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), user.ErrorStr)
             user.AuthorisedBy = 1
-            Assert.True(user.Pass(1))
+            Assert.True(user.Pass(1001))
             Assert.True(user.GetRecordbyAlphacode(alpha))
         End If
         Dim teller As Integer = user.code
 
         ' The client's terminal, found or entered by its node address.
-        terminal = New bTerminals().GetTerminalNo("J08-COUNTER", 1, teller)
+        terminal = New bTerminals().GetTerminalNo("J08-COUNTER", 1001, teller)
         Assert.NotEqual(0S, terminal)
 
         Dim ca As New bCashierAccounts
-        If Not ca.GetRecord(1, teller, "INR") Then
-            ca = New bCashierAccounts With {.BranchCode = 1, .CashierId = teller, .CurrencyCode = "INR", .TellerGLAcNo = CLng(TellerGL), .EntryOpr = 1, .EntryNode = 3}
+        If Not ca.GetRecord(1001, teller, "INR") Then
+            ca = New bCashierAccounts With {.BranchCode = 1001, .CashierId = teller, .CurrencyCode = "INR", .TellerGLAcNo = CLng(TellerGL), .EntryOpr = 1, .EntryNode = 3}
             Assert.True(ca.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             ca.EntrySupervisor = 1
-            Assert.True(ca.Pass(1, teller, "INR"))
+            Assert.True(ca.Pass(1001, teller, "INR"))
         End If
 
         Dim drawer As New bCashier
-        If Not drawer.GetRecordByCurrCode(1, "INR", teller) Then
-            drawer = New bCashier With {.BranchCode = 1, .Code = teller, .CurrencyCode = "INR",
+        If Not drawer.GetRecordByCurrCode(1001, "INR", teller) Then
+            drawer = New bCashier With {.BranchCode = 1001, .Code = teller, .CurrencyCode = "INR",
                 .OpeningBalance = 1000D, .ClosingBalance = 1000D, .C100 = 10}
             Assert.True(drawer.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
@@ -246,13 +245,13 @@ Public Class CashJobTests
         ' the names this class compares with.
         Dim receipt As Boolean = optionId = EnumClass.eReceiptPayment.AcToAcReceipt
         Dim crdr As Short = If(receipt, 1S, 4S)
-        Dim t As New bCashierTransactions With {.BranchCode = 1, .TrnDate = WorkingDate, .CashierNumber = CShort(teller),
+        Dim t As New bCashierTransactions With {.BranchCode = 1001, .TrnDate = WorkingDate, .CashierNumber = CShort(teller),
             .CashierID = CShort(teller), .EntryNode = terminal, .OptionId = optionId, .AcNo = acno,
             .CrDr = If(receipt, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit),
             .Amount = amount, .CurrencyCode = "INR", .TrnSubOption = bCashierTransactions.CashierTrnSubOptionEnum.cshCrGeneral}
         Assert.True(t.IsValidAccount(acno, CShort(optionId)), t.ErrorStr)
         With t.MyDailyTrn
-            .AcNo = acno : .BranchCode = 1 : .TrnDate = WorkingDate : .CrDr = crdr : .Amount = amount
+            .AcNo = acno : .BranchCode = 1001 : .TrnDate = WorkingDate : .CrDr = crdr : .Amount = amount
             .TrnType = EnumClass.TransactionTypeEnum.CASH : .VoucherType = t.VoucherType
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.CASHIERMODULE : .CurrencyCode = "INR" : .CurrencyRate = 1
             .CurrencyAmount = amount : .Particulars = "J08 CASH" : .OperatorID = teller : .EntryNode = terminal

@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums.EnumClass
 
 ' J03 currency and rates and J04 chart of accounts, run as the client runs them on the SQL Server
 ' stand-in with the database folder's starting data (INR base currency, account types 1 GL, 2 PL,
-' 10 SB, branch 1). Each save first reads the record, so a second run updates what the first made.
+' 10 SB, branch 1001). Each save first reads the record, so a second run updates what the first made.
 Public Class ChartJobTests
 
     <Fact>
@@ -33,7 +33,7 @@ Public Class ChartJobTests
 
         Dim sMsg As String = ""
         Dim rates As New bCurrencyRateParameter
-        Assert.True(rates.UpdateCurrencyRate("USD^83.0^84.0^82.0^85.0|EUR^89.75^90.75^88.0^92.0", sMsg, 3, 1, 1, #12/14/2026#, 0))
+        Assert.True(rates.UpdateCurrencyRate("USD^83.0^84.0^82.0^85.0|EUR^89.75^90.75^88.0^92.0", sMsg, 3, 1001, 1, #12/14/2026#, 0))
         Dim sheet As DataTable = rates.GetCurrencyRate()
         Assert.Equal(84D, CDec(sheet.Select("Currency = 'USD'")(0)("SellingRate")))
         Assert.Equal(88D, CDec(sheet.Select("Currency = 'EUR'")(0)("MinRate")))
@@ -42,7 +42,7 @@ Public Class ChartJobTests
         Assert.False(rates.ValidateRate("USD", 90))
 
         Dim pattern As New bMoneyExRatePattern
-        Assert.True(pattern.UpdateCurrencyRatePattern(1, "RETAIL", "USD^0.5^0.4^0.3^0.2|EUR^0.6^0.5^0.4^0.3", sMsg, 3, 1, 1, #12/14/2026#, 0))
+        Assert.True(pattern.UpdateCurrencyRatePattern(1, "RETAIL", "USD^0.5^0.4^0.3^0.2|EUR^0.6^0.5^0.4^0.3", sMsg, 3, 1001, 1, #12/14/2026#, 0))
         Dim rows As DataTable = pattern.GetCurrencyRatePattern(1)
         Assert.Equal("RETAIL", rows.Select("Currency = 'USD'")(0)("Name"))
         Assert.Equal(0.3D, CDec(rows.Select("Currency = 'EUR'")(0)("SellVarianceMinus")))
@@ -55,22 +55,22 @@ Public Class ChartJobTests
         Client.Run(AddressOf ChartScenario)
     End Sub
 
-    ' Account numbers BBBB TTT NNNNNN: 1001000001 cash GL head, 1002000001 interest PL head of branch 1.
-    Private Const CashGL As Double = 1001000001, InterestPL As Double = 1002000001
+    ' Account numbers BBBB TTT NNNNNN: 1001001000001 cash GL head, 1001002000001 interest PL head of branch 1001.
+    Private Const CashGL As Double = 1001001000001, InterestPL As Double = 1001002000001
 
     Private Shared Sub ChartScenario()
         For Each h In {New With {.AcNo = CashGL, .Nature = CShort(GLPLAccountNatureEnum.Asset)},
                        New With {.AcNo = InterestPL, .Nature = CShort(GLPLAccountNatureEnum.Liability)}}
             Dim head As New bGLPL
             Dim mode = If(head.GetRecord(h.AcNo), DataUpdateEnum.Update, DataUpdateEnum.Insert)
-            head.AcNo = h.AcNo : head.BranchCode = 1 : head.AccountNature = h.Nature : head.TrnAllow = 1 : head.BalanceAllow = 1
+            head.AcNo = h.AcNo : head.BranchCode = 1001 : head.AccountNature = h.Nature : head.TrnAllow = 1 : head.BalanceAllow = 1
             head.IsNewGLPLEntry_UPdate = True : head.Operator_Renamed = 1 : head.NodeId = 3
             Assert.True(head.InsertUpdateRecord(mode))
             Dim back As New bGLPL
             Assert.True(back.GetRecord(h.AcNo))
             Assert.Equal(h.Nature, back.AccountNature)
             Assert.Equal(1, back.TrnAllow)
-            Assert.True(New bBranchGLPL().GetRecord(1, h.AcNo))
+            Assert.True(New bBranchGLPL().GetRecord(1001, h.AcNo))
         Next
 
         Dim sb As New bAccountType
@@ -79,19 +79,19 @@ Public Class ChartJobTests
         Assert.Equal(2S, sb.BaseType)
 
         Dim br As New bAccountTypeBr
-        Dim exists As Boolean = br.GetRecord(10, 1, "INR")
-        br.Code = 10 : br.BranchCode = 1 : br.CurrencyCode = "INR"
+        Dim exists As Boolean = br.GetRecord(10, 1001, "INR")
+        br.Code = 10 : br.BranchCode = 1001 : br.CurrencyCode = "INR"
         br.MinCreditInterestRate = 3D : br.MaxCreditInterestRate = 6D : br.CreditInterestRate = 4D
         br.AddEdit = If(exists, AcAddEditEnum.Modify, AcAddEditEnum.Add) : br.LastCorrectionOpr = 1 : br.CorrectedNode = 3
         Assert.True(br.IsValid())
         Assert.True(br.InsertUpdateRecord(If(exists, DataUpdateEnum.Update, DataUpdateEnum.Insert)))
         Dim brBack As New bAccountTypeBr
-        Assert.True(brBack.GetRecord(10, 1, "INR"))
+        Assert.True(brBack.GetRecord(10, 1001, "INR"))
         Assert.Equal(4D, brBack.CreditInterestRate)
         Assert.Equal(6D, brBack.MaxCreditInterestRate)
 
         ' A maximum interest rate without a minimum is refused with the code's own message.
-        Dim bad As New bAccountTypeBr With {.Code = 10, .BranchCode = 1, .CurrencyCode = "INR", .MaxCreditInterestRate = 6D}
+        Dim bad As New bAccountTypeBr With {.Code = 10, .BranchCode = 1001, .CurrencyCode = "INR", .MaxCreditInterestRate = 6D}
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0121") & "|", bad.ErrorStr)
 

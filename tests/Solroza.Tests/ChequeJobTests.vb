@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J10 cheque books, run as the client runs them on the SQL Server stand-in: two 25-leaf books of a new
-' series taken into HO stock (branch 9999), despatched to branch 1, passed, received and passed at the
+' series taken into HO stock (branch 9999), despatched to branch 1001, passed, received and passed at the
 ' branch; the first issued from branch stock to an SB account and passed; a leaf paid, a leaf stopped.
 Public Class ChequeJobTests
 
@@ -16,7 +16,6 @@ Public Class ChequeJobTests
     End Sub
 
     Private Shared Sub StockScenario()
-        HeadOffice()
         ' Each run takes two new books after those of earlier runs.
         Dim start As Integer = New dChequeBookStockTrnHO().GetRecord(0, "select * from chequebookstocktrnho where series='" & Series & "'").Rows.Count * 25 + 1
         For i As Integer = 0 To 1
@@ -25,9 +24,9 @@ Public Class ChequeJobTests
         Next
 
         Dim summary As New bChequeBookSummary
-        summary.GetRecord(1)
+        summary.GetRecord(1001)
         Dim held As Integer = summary.Pages25
-        Dim despatch As New bChequeBookStockTrnHO With {.BranchCode = 1, .Pages = 25, .Series = Series, .StartPage = start,
+        Dim despatch As New bChequeBookStockTrnHO With {.BranchCode = 1001, .Pages = 25, .Series = Series, .StartPage = start,
             .lngNoOfBooks = 2, .CurrencyCode = "INR", .DispatchThru = "COURIER", .lngUserID = 1}
         Assert.True(despatch.IsValidIssueToBranchMain(), despatch.ErrorStr)
         Assert.True(despatch.IsValidIssueToBranchDtl(), despatch.ErrorStr)
@@ -36,38 +35,38 @@ Public Class ChequeJobTests
         Assert.True(despatch.PassRejectDespatch(queue, 1, EnumClass.TransactionPassRejectEnum.Pass))
 
         ' The same books can't be despatched twice.
-        Dim again As New bChequeBookStockTrnHO With {.BranchCode = 1, .Pages = 25, .Series = Series, .StartPage = start,
+        Dim again As New bChequeBookStockTrnHO With {.BranchCode = 1001, .Pages = 25, .Series = Series, .StartPage = start,
             .lngNoOfBooks = 2, .CurrencyCode = "INR"}
         Assert.False(again.IsValidIssueToBranchDtl())
         Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0277") & "|" &
                      again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0278") & "|", again.ErrorStr)
 
         Dim inward As New bBranchInwardChqTrn
-        Assert.Equal(queue, QueueAuto(inward.GetListToMarkReceived(1), start))
+        Assert.Equal(queue, QueueAuto(inward.GetListToMarkReceived(1001), start))
         Assert.True(inward.MarkAsReceived(queue, 1))
         Assert.True(inward.PassRejectForMarkReceived(queue, 2, EnumClass.TransactionPassRejectEnum.Pass))
-        Assert.True(summary.GetRecord(1))
+        Assert.True(summary.GetRecord(1001))
         Assert.Equal(held + 2, summary.Pages25)
-        Dim stock As DataTable = New bChequeBookStockTrnBr().GetAvailableSeriesForIssue(1, 25, 0, "INR")
+        Dim stock As DataTable = New bChequeBookStockTrnBr().GetAvailableSeriesForIssue(1001, 25, 0, "INR")
         Assert.Single(stock.Select("series='" & Series & "'"))
 
         ' The first book goes to a new SB account, marked by the maker and passed by a checker.
         ChequeBooksForSb()
-        Dim custNo As Integer = NewCustomer(1, "MEERA NAIR")
-        Dim acno As Double = OpenAccountAt(1, "MEERA NAIR", 10, custNo)
-        Dim issue As New bChequeBookStockTrnBr With {.BranchCode = 1, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
+        Dim custNo As Integer = NewCustomer(1001, "MEERA NAIR")
+        Dim acno As Double = OpenAccountAt(1001, "MEERA NAIR", 10, custNo)
+        Dim issue As New bChequeBookStockTrnBr With {.BranchCode = 1001, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
             .StartPage = start, .lngNoOfBooks = 1, .CurrencyCode = "INR", .lngUserID = 1, .DispatchThru = "BY HAND"}
         Assert.True(issue.MarkChequeBookForCustomer(False), issue.ErrorStr)
-        Dim request() As DataRow = issue.GetListForCustomerDespatchAutho(1, 0).Select("acno=" & acno)
+        Dim request() As DataRow = issue.GetListForCustomerDespatchAutho(1001, 0).Select("acno=" & acno)
         Assert.Single(request)
         Assert.True(issue.PassRejectForCustomerDespatch(CInt(request(0)("auto")), 2, False, EnumClass.TransactionPassRejectEnum.Pass), issue.ErrorStr)
 
         Dim book As New bChequeBook
-        Assert.True(book.GetRecordForTransaction(1, acno, start + 24, Series))
+        Assert.True(book.GetRecordForTransaction(1001, acno, start + 24, Series))
         Assert.Equal(start, book.ChequeNumber)
         Assert.Equal(1S, book.Authorised)
         Assert.Equal(New String("0"c, 25), book.PaidInd)
-        Assert.True(book.IsValidChequeNumber(acno, start, 1, Series, False), book.ErrorStr)
+        Assert.True(book.IsValidChequeNumber(acno, start, 1001, Series, False), book.ErrorStr)
 
         ' Leaf 1 paid by a transfer withdrawal that quotes it (J07: the account is funded from a GL head
         ' first, each batch passed), leaf 2 stopped; a number outside the book is not found.
@@ -76,36 +75,36 @@ Public Class ChequeJobTests
         OpenHead(Head, "J10 CHEQUE PAYMENTS")
         Transfer(Head, acno, 1000D, 0)
         Transfer(acno, Head, 400D, start)
-        Assert.True(book.GetRecordForTransaction(1, acno, start, Series))
+        Assert.True(book.GetRecordForTransaction(1001, acno, start, Series))
         Assert.Equal("1" & New String("0"c, 24), book.PaidInd)
         Assert.True(book.ChequeStatusMarking(1, acno, start + 1, Series))
         Dim check As New bChequeBook
-        Assert.False(check.IsValidChequeNumber(acno, start, 1, Series, False))
+        Assert.False(check.IsValidChequeNumber(acno, start, 1001, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0153") & "|", check.ErrorStr)
         check = New bChequeBook
-        Assert.False(check.IsValidChequeNumber(acno, start + 1, 1, Series, False))
+        Assert.False(check.IsValidChequeNumber(acno, start + 1, 1001, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0152") & "|", check.ErrorStr)
         check = New bChequeBook
-        Assert.False(check.IsValidChequeNumber(acno, start + 25, 1, Series, False))
+        Assert.False(check.IsValidChequeNumber(acno, start + 25, 1001, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0148") & "|", check.ErrorStr)
     End Sub
 
     ' A transfer batch Dr drAcno / Cr crAcno, passed; the debit quotes leaf chq of the series when given.
     Private Shared Sub Transfer(ByVal drAcno As Double, ByVal crAcno As Double, ByVal amount As Decimal, ByVal chq As Integer)
-        Dim dr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
+        Dim dr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = #12/14/2026#,
             .AcNo = drAcno, .CrDr = EnumClass.TransactionNatureEnum.TransferDebit, .Amount = amount, .TrnType = 3,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher,
             .ChequeNumber = chq, .ChequeAlpha = If(chq = 0, "", Series), .ChequeDate = #12/14/2026#,
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3}
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1, .TrnDate = #12/14/2026#,
+        Dim cr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = #12/14/2026#,
             .AcNo = crAcno, .CrDr = EnumClass.TransactionNatureEnum.Credit, .Amount = amount, .TrnType = 3,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher,
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3,
             .ScrollID = dr.ScrollID, .TDBatchNumber = dr.TDBatchNumber}
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
     End Sub
 
     ' Savings accounts (type 10) get the cheque book facility.
@@ -115,17 +114,6 @@ Public Class ChequeJobTests
         If sb.CheqBkFacilityApplicable = 1 Then Return
         sb.CheqBkFacilityApplicable = 1
         Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-    End Sub
-
-    ' The head office is branch 9999 (the code reads branch 0 as 9999): entered once like branch 1.
-    Private Shared Sub HeadOffice()
-        Dim ho As New bBranchMaster
-        If ho.GetRecord(9999) Then Return
-        Assert.True(ho.GetRecord(1))
-        ho.Code = 9999
-        ho.Name = "HEAD OFFICE"
-        ho.AlphaCode = "HO"
-        Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
     Private Shared Function QueueAuto(ByVal list As DataTable, ByVal start As Integer) As Integer

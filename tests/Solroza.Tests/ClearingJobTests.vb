@@ -73,7 +73,7 @@ Public Class ClearingJobTests
             Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
             recs.Add(chq.TrnAuto)
             Dim pass As New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
-            Assert.True(pass.PassTrn(1, chq.TrnAuto, WorkingDate), pass.ErrorStr)
+            Assert.True(pass.PassTrn(1001, chq.TrnAuto, WorkingDate), pass.ErrorStr)
         Next
         ' A cheque on a branch the clearing bank does not have is refused.
         Dim wrong As bClearingTransactions = Cheque(acs(0), 101, 100D, 503)
@@ -82,24 +82,24 @@ Public Class ClearingJobTests
         Assert.Equal(wrong.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0310") & "|", wrong.ErrorStr)
 
         Dim lot As New bClearingTransactions
-        Assert.True(lot.GenerateLotEntry(1, 1S, "12/14/2026^" & recs(0) & "^0^2|", 1), lot.ErrorStr)
+        Assert.True(lot.GenerateLotEntry(1001, 1S, "12/14/2026^" & recs(0) & "^0^2|", 1), lot.ErrorStr)
         Dim post As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
-        Assert.True(post.PostClearing(1, WorkingDate), post.ErrorStr)
+        Assert.True(post.PostClearing(1001, WorkingDate), post.ErrorStr)
         For i As Integer = 0 To 1
             Assert.Equal(2000D + i * 500D, Balance(acs(i)).AccountMaster.ShadowCr)
         Next
 
         ' The second cheque comes back unpaid for insufficient funds; the first is realised.
         Dim ret As New bClearingTransactions With {.OperatorID = 1, .Supervisor = checker, .EntryNode = 3}
-        Assert.True(ret.PostReturnMarking("1^12/14/2026^" & recs(1) & "^" & Insufficient & "|"), ret.ErrorStr)
+        Assert.True(ret.PostReturnMarking("1001^12/14/2026^" & recs(1) & "^" & Insufficient & "|"), ret.ErrorStr)
         Dim release As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
-        Assert.True(release.ReleaseClearing(1, WorkingDate, Nothing, recs(0)), release.ErrorStr)
+        Assert.True(release.ReleaseClearing(1001, WorkingDate, Nothing, recs(0)), release.ErrorStr)
         Dim realised As bAccounts = Balance(acs(0))
         Assert.Equal(2000D, realised.AccountMaster.ClearBalance)
         Dim returned As bAccounts = Balance(acs(1))
         Assert.Equal(0D, returned.AccountMaster.ClearBalance)
         Dim back As New bOutwardReturn
-        Assert.True(back.GetRecord(recs(1), WorkingDate, 1))
+        Assert.True(back.GetRecord(recs(1), WorkingDate, 1001))
         Assert.Equal(2500D, back.Amount)
         Assert.Equal(CInt(Insufficient), back.Reason1)
     End Sub
@@ -122,7 +122,7 @@ Public Class ClearingJobTests
         For Each amt As Decimal In {1200D, 90000D}
             Dim item As New bInwardClearingFile With {.ClgHouseId = 1, .ClgBankCityCd = 1, .ClgBankCd = 101, .ClgBrCd = 1,
                 .OWNBrCityCd = 1, .OWNBankCd = 900, .OWNBrCd = 1, .FLDATE = WorkingDate, .FLAMT = amt,
-                .FLCHQNO = 700001 + items.Count, .FLTRNCD = 10, .Status = 3, .BranchCode = 1, .MultipleAcNos = "", .Remarks = ""}
+                .FLCHQNO = 700001 + items.Count, .FLTRNCD = 10, .Status = 3, .BranchCode = 1001, .MultipleAcNos = "", .Remarks = ""}
             Assert.True(item.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             ' The new item's number is found in the clearing house's list (the latest of its cheque).
             Dim auto As Integer = 0
@@ -133,8 +133,7 @@ Public Class ClearingJobTests
             items.Add(auto)
         Next
 
-        ' The first is debited to the account (its check stops at the inter-branch rule: an SB number
-        ' of branch 1 has no branch in it). A debit dated past the working date is refused.
+        ' The first is debited to the account. A debit dated past the working date is refused.
         Dim paid As bDailyTransactions = InwardDebit(acno, 1200D, 700001)
         Assert.True(paid.InsertUpdateRecord(), paid.ErrorStr)
         Dim late As bDailyTransactions = InwardDebit(acno, 90000D, 700002)
@@ -143,7 +142,7 @@ Public Class ClearingJobTests
         Assert.StartsWith(late.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", late.ErrorStr)
 
         ' It goes back to the presenting bank unpaid, for insufficient funds.
-        Dim ret As New bInwardReturn With {.BranchCode = 1, .TrnDate = WorkingDate, .Acno = acno, .ChequeNo = 700002,
+        Dim ret As New bInwardReturn With {.BranchCode = 1001, .TrnDate = WorkingDate, .Acno = acno, .ChequeNo = 700002,
             .ChequeDate = #12/12/2026#, .BankCode = 101, .ClgBranchCode = 1, .ClgDate = WorkingDate, .Amount = 90000D,
             .Reason1 = Insufficient, .Operator_Renamed = 1, .Supervisor = checker, .Authorised = 1, .CurrencyCode = "INR",
             .CurrencyRate = 1, .CurrencyAmount = 90000D, .ClearBalance = clear0}
@@ -172,7 +171,7 @@ Public Class ClearingJobTests
 
     ' A clearing debit of an inward cheque on the account, as the branch posts it.
     Friend Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
-        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1,
+        Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1001,
             .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = 2,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule, .VoucherType = EnumClass.VoucherTypesEnum.InwardClearing,
             .ChequeNumber = chq, .ChequeDate = #12/12/2026#, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount,
@@ -186,12 +185,12 @@ Public Class ClearingJobTests
         Dim chq As bClearingTransactions = Cheque(acno, 102, amount, 601)
         Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
         Dim rec As Integer = chq.TrnAuto
-        Assert.True(New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}.PassTrn(1, rec, WorkingDate))
-        Assert.True(New bClearingTransactions().GenerateLotEntry(1, 1S, "12/14/2026^" & rec & "^0^1|", 1))
+        Assert.True(New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}.PassTrn(1001, rec, WorkingDate))
+        Assert.True(New bClearingTransactions().GenerateLotEntry(1001, 1S, "12/14/2026^" & rec & "^0^1|", 1))
         Dim post As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
-        Assert.True(post.PostClearing(1, WorkingDate, Nothing, rec), post.ErrorStr)
+        Assert.True(post.PostClearing(1001, WorkingDate, Nothing, rec), post.ErrorStr)
         Dim release As New bClearingTransactions With {.OperatorID = 1, .EntryNode = 3}
-        Assert.True(release.ReleaseClearing(1, WorkingDate, Nothing, rec), release.ErrorStr)
+        Assert.True(release.ReleaseClearing(1001, WorkingDate, Nothing, rec), release.ErrorStr)
     End Sub
 
     Private Shared Function Balance(ByVal acno As Double) As bAccounts
@@ -204,14 +203,14 @@ Public Class ClearingJobTests
     Private Const ClearingHead As Double = 9999001001101
 
     Private Shared Function Cheque(ByVal acno As Double, ByVal bank As Integer, ByVal amount As Decimal, ByVal no As Integer) As bClearingTransactions
-        Return New bClearingTransactions With {.BranchCode = 1, .Acno = acno, .Amount = amount, .ClgType = 1, .BankCode = bank,
+        Return New bClearingTransactions With {.BranchCode = 1001, .Acno = acno, .Amount = amount, .ClgType = 1, .BankCode = bank,
             .ClgBranch = 1, .TrnType = 2, .CrDr = EnumClass.TransactionNatureEnum.ClearingCredit, .ChequeNumber = no, .ChequeDate = #12/10/2026#, .drawername = "DRAWER " & no,
             .VoucherType = EnumClass.VoucherTypesEnum.Clg_Transfer, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule,
             .CurrencyCode = "INR", .OperatorID = 1, .EntryNode = 3, .Particulars = "CLEARING"}
     End Function
 
     ' The posting procedures (created by the client with the bank in day-end mode), the clearing GL
-    ' head of city 1, branch 1's presentation date and a checker; gives the checker's user code.
+    ' head of city 1, branch 1001's presentation date and a checker; gives the checker's user code.
     Friend Shared Function Setup() As Integer
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
@@ -227,11 +226,11 @@ Public Class ClearingJobTests
         End Try
         Dim head As New bGLPL
         If Not head.GetRecord(ClearingHead) Then
-            Dim ac As New bAccounts With {.AcNo = ClearingHead, .BranchCode = 1, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
+            Dim ac As New bAccounts With {.AcNo = ClearingHead, .BranchCode = 1001, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",
                 .Name = "CLEARING ACCOUNT", .OpeningDate = WorkingDate, .ProcessOver = 1, .BalanceVisibleLevel = "0", .AllowAccessFromOtherBranch = 1}
             Assert.True(ac.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), ac.ErrorStr)
-            Assert.True(New bAccountCodes With {.Acno = ClearingHead, .BranchCode = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            head.AcNo = ClearingHead : head.BranchCode = 1 : head.IsNewGLPLEntry_UPdate = True
+            Assert.True(New bAccountCodes With {.Acno = ClearingHead, .BranchCode = 1001}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            head.AcNo = ClearingHead : head.BranchCode = 1001 : head.IsNewGLPLEntry_UPdate = True
             Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
         Dim city As New bCities
@@ -241,13 +240,13 @@ Public Class ClearingJobTests
             Assert.True(city.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
         Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
+        Assert.True(branch.GetRecord(1001))
         If Not IsDate(branch.ClgPresentationDt) Then
             branch.ClgPresentationDt = WorkingDate
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
         ' Passing levels are kept per branch grade; admin's level 9 may post on accounts of
-        ' other branches (an SB number of branch 1 reads as another branch's).
+        ' other branches.
         If Val(branch.BranchGrade) = 0 Then
             branch.BranchGrade = "1"
             Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
@@ -260,22 +259,29 @@ Public Class ClearingJobTests
             End If
             Assert.True(pl.InsertUpdateRecord())
         End If
+        ' Savings accounts take their first entry, and a new account's credits up to 10 lakh, by clearing.
+        Dim sb As New bAccountType
+        Assert.True(sb.GetRecord(10, "INR"))
+        If sb.FirstEntryClgAllowed <> 1 OrElse sb.CrOtherLimit < 1000000D Then
+            sb.FirstEntryClgAllowed = 1 : sb.CrOtherLimit = 1000000D
+            Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
         Return Checker()
     End Function
 
     ' An authorised customer with a passed SB account (type 10).
     Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
-        Dim no As Integer = NewCustomer(1, name)
+        Dim no As Integer = NewCustomer(1001, name)
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
-        Dim last As Long = ac.GetLastAccountNo(1, 10)
-        ac.AcNo = If(last = 0, 1010000001L, last + 1)
-        ac.BranchCode = 1 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
+        Dim last As Long = ac.GetLastAccountNo(1001, 10)
+        ac.AcNo = If(last = 0, 1001010000001L, last + 1)
+        ac.BranchCode = 1001 : ac.AcType = 10 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(10, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0"
-        ac.AllowAccessFromOtherBranch = 1 ' its number does not carry branch 1 (gBranchCode reads 13-digit numbers)
+        ac.AllowAccessFromOtherBranch = 1
         Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add))
-        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = 1001
         Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
         ' The opening screens are done: the client marks the process over.
         ac.ProcessOver = 1

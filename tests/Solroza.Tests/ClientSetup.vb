@@ -26,7 +26,7 @@ Friend Module ClientSetup
     End Sub
 
     ' The passing limits of a user level at the branch's grade.
-    Public Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal, Optional ByVal branchCode As Integer = 1)
+    Public Sub SetPassingLimit(ByVal level As Short, ByVal limit As Decimal, Optional ByVal branchCode As Integer = 1001)
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(branchCode))
         ' Passing levels are kept per branch grade (grade 0 is stored as no grade), so the branch gets grade 1.
@@ -48,7 +48,7 @@ Friend Module ClientSetup
 
     ' A GL head of type 1 (or a PL head, type 2): its account row with its statistical codes, then its
     ' GL/PL row with the branch copies. Opened once; a later call finds it.
-    Public Sub OpenHead(ByVal acno As Double, ByVal name As String, Optional ByVal branchCode As Integer = 1,
+    Public Sub OpenHead(ByVal acno As Double, ByVal name As String, Optional ByVal branchCode As Integer = 1001,
                         Optional ByVal nature As EnumClass.eAccountNature = 0, Optional ByVal acType As Short = 1)
         Dim head As New bGLPL
         If head.GetRecord(acno) Then Return
@@ -67,7 +67,7 @@ Friend Module ClientSetup
     Public Function Checker() As Integer
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("checker") Then
-            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1, .LogInBranch = 1,
+            user = New bUsers With {.AlphaCode = "checker", .Name = "CHECKER", .BranchCode = 1001, .LogInBranch = 1001,
                 .PassingLevel = 1, .ChangeFrequency = 30, .Password = "Checker@123"}
             Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.True(user.GetRecordbyAlphacode("checker"))
@@ -75,12 +75,12 @@ Friend Module ClientSetup
         Return user.Code
     End Function
 
-    ' A branch entered once as a copy of branch 1 (same working date and grade); online sets it on line
+    ' A branch entered once as a copy of branch 1001 (same working date and grade); online sets it on line
     ' (the data layer reads HODesignatedStatus 0 as off-line).
     Public Sub CopyBranch(ByVal code As Integer, ByVal name As String, ByVal alpha As String, Optional ByVal online As Boolean = False)
         Dim b As New bBranchMaster
         If b.GetRecord(code) Then Return
-        Assert.True(b.GetRecord(1))
+        Assert.True(b.GetRecord(1001))
         b.Code = code : b.Name = name : b.AlphaCode = alpha
         If online Then b.HODesignatedStatus = CType(1, EnumClass.BranchStatusEnum)
         Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))

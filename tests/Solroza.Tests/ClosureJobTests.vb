@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J25 account closure, run as the client runs it on the SQL Server stand-in: two SB accounts of
-' branch 1, each credited 1000 from a GL head; the first closed by cash, the second by transfer to
+' branch 1001, each credited 1000 from a GL head; the first closed by cash, the second by transfer to
 ' the head (a transfer to itself refused), each closing passed by the checker: status closed and
 ' balance 0. An SB account marked inactive to 31-Dec (an end before the working date refused), the
 ' marking passed, then marked for reversal and the reversal passed: the account is regular again.
@@ -22,7 +22,6 @@ Public Class ClosureJobTests
 
     Private Shared Sub ClosureScenario()
         CreatePostingProcedures()
-        OpenHeadOffice()
         OpenHead(Head, "J25 CLOSING SETTLEMENTS")
         SetPassingLimit(9, 100000D)
         Dim supervisor As Integer = Checker()
@@ -31,14 +30,14 @@ Public Class ClosureJobTests
 
         ' Closed by cash (settlement code 1, cash debit of the balance) with the charges the code computes.
         Dim cash As bAcClosing = Closing(byCash)
-        Assert.True(cash.MarkAcAsClose(1, 1, 0, 1000D - cash.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, ""), cash.ErrorStr)
+        Assert.True(cash.MarkAcAsClose(1001, 1, 0, 1000D - cash.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, ""), cash.ErrorStr)
 
         ' Closed by transfer (code 3: the head credited); the account itself as the transfer account is refused.
         Dim self As bAcClosing = Closing(byTransfer)
-        Assert.False(self.MarkAcAsClose(1, 3, byTransfer, 1000D, 0, WorkingDate, 1, False, 1, 0, False, ""))
+        Assert.False(self.MarkAcAsClose(1001, 3, byTransfer, 1000D, 0, WorkingDate, 1, False, 1, 0, False, ""))
         Assert.Equal(self.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0132") & "|", self.ErrorStr)
         Dim trf As bAcClosing = Closing(byTransfer)
-        Assert.True(trf.MarkAcAsClose(1, 3, Head, 1000D - trf.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), trf.ErrorStr)
+        Assert.True(trf.MarkAcAsClose(1001, 3, Head, 1000D - trf.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), trf.ErrorStr)
 
         For Each acno As Double In {byCash, byTransfer}
             Dim pass As New bAcClosing
@@ -63,10 +62,10 @@ Public Class ClosureJobTests
         Dim supervisor As Integer = Checker()
         Dim acno As Double = OpenSb("MEENA PILLAI", supervisor)
 
-        Dim early As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1, .InActiveFrom = #11/30/2026#, .InActiveUpTo = #12/1/2026#}
+        Dim early As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1001, .InActiveFrom = #11/30/2026#, .InActiveUpTo = #12/1/2026#}
         Assert.False(early.IsValid())
         Assert.Equal(early.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0925") & "|", early.ErrorStr)
-        Dim mark As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1, .InActiveFrom = WorkingDate, .InActiveUpTo = #12/31/2026#, .Operator_Renamed = 1}
+        Dim mark As New bInActiveAccountHistory With {.Acno = acno, .BranchCode = 1001, .InActiveFrom = WorkingDate, .InActiveUpTo = #12/31/2026#, .Operator_Renamed = 1}
         Assert.True(mark.IsValid(), mark.ErrorStr)
         Assert.True(mark.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim marked As New bAccounts
@@ -74,10 +73,10 @@ Public Class ClosureJobTests
         Assert.Equal(EnumClass.AccountStatusEnum.Inactive, marked.Status)
 
         ' The checker passes it from the branch's list, then the reversal from the reversal list.
-        Dim auto As Integer = CInt(New bInActiveAccountHistory().GetListForAuthorisation(1, supervisor).Select("acno = " & acno)(0)("auto"))
+        Dim auto As Integer = CInt(New bInActiveAccountHistory().GetListForAuthorisation(1001, supervisor).Select("acno = " & acno)(0)("auto"))
         Assert.True(New bInActiveAccountHistory().PassReject(auto, supervisor, EnumClass.TransactionPassRejectEnum.Pass, 3))
         Assert.True(New bInActiveAccountHistory().MarkForReversal(auto))
-        Assert.Single(New bInActiveAccountHistory().GetListForReversalAuthorisation(1).Select("acno = " & acno))
+        Assert.Single(New bInActiveAccountHistory().GetListForReversalAuthorisation(1001).Select("acno = " & acno))
         Assert.True(New bInActiveAccountHistory().PassReject(auto, supervisor, EnumClass.TransactionPassRejectEnum.Pass, 3))
         Dim revived As New bAccounts
         Assert.True(revived.GetRecord(acno))
@@ -125,18 +124,6 @@ Public Class ClosureJobTests
         Assert.Equal(0D, closed.AccountMaster.ClearBalance)
     End Sub
 
-    ' Branch 9999, the head office, whose working date the closing's pass posts on (FetchWorkingDate(0)):
-    ' a copy of branch 1 under its code.
-    Private Shared Sub OpenHeadOffice()
-        Dim br As New bBranchMaster
-        If br.GetRecord(9999) Then Return
-        Assert.True(br.GetRecord(1))
-        br.Code = 9999
-        br.Name = "HEAD OFFICE"
-        br.AlphaCode = "HO"
-        Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-    End Sub
-
     ' A closing request as the client fills it: the account, the working date and the charges.
     Private Shared Function Closing(ByVal acno As Double) As bAcClosing
         Dim c As New bAcClosing With {.Acno = acno, .CloseDate = WorkingDate, .ClosingBranch = 1}
@@ -147,15 +134,15 @@ Public Class ClosureJobTests
 
     ' An authorised customer with an SB account (type 10) passed by the checker, credited 1000 from the head.
     Private Shared Function OpenSb(ByVal name As String, ByVal supervisor As Integer) As Double
-        Dim acno As Double = OpenAccountAt(1, name, 10, 0, supervisor, True)
-        Dim dr As bDailyTransactions = Voucher(1, Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D, "J25 TRANSFER")
+        Dim acno As Double = OpenAccountAt(1001, name, 10, 0, supervisor, True)
+        Dim dr As bDailyTransactions = Voucher(1001, Head, EnumClass.TransactionNatureEnum.TransferDebit, 1000D, "J25 TRANSFER")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(1, acno, EnumClass.TransactionNatureEnum.Credit, 1000D, "J25 TRANSFER")
+        Dim cr As bDailyTransactions = Voucher(1001, acno, EnumClass.TransactionNatureEnum.Credit, 1000D, "J25 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
         Return acno
     End Function
 

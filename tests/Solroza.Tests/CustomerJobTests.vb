@@ -15,7 +15,7 @@ Public Class CustomerJobTests
         For Each baseType As Short In {EnumClass.CustomerTypesEnum.Individual, EnumClass.CustomerTypesEnum.Corporate}
             Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
             Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = baseType, .CustomerType = baseType - 4S,
-                .BranchCode = 1, .TITLE = "MR", .Name = "ASHA K RAO", .OpenDate = #12/14/2026#, .OperatorID = 1}
+                .BranchCode = 1001, .TITLE = "MR", .Name = "ASHA K RAO", .OpenDate = #12/14/2026#, .OperatorID = 1}
             Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
             Dim names As New bCustomerNames With {.Code = no, .FirstName = "ASHA", .MiddleName = "K", .LastName = "RAO"}
@@ -63,7 +63,7 @@ Public Class CustomerJobTests
             Assert.True(check.GetRecord(no))
             Assert.Equal("ASHA K MENON", check.Name)
 
-            Dim hist As DataTable = New bChangeHistory().GetListByBatchId(rename.iBatchID, 1)
+            Dim hist As DataTable = New bChangeHistory().GetListByBatchId(rename.iBatchID, 1001)
             Assert.Equal(1, hist.Rows.Count)
             Assert.Equal("RAO", hist.Rows(0)("OldValue"))
             Assert.Equal("MENON", hist.Rows(0)("NewValue"))

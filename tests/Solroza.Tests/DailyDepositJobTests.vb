@@ -3,9 +3,9 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J17 daily deposits, run as the client runs them on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026, daily deposit type 30), at a branch of four digits
-' entered as a copy of branch 1 (the code reads an account's branch from the top of a 13-digit number,
-' gBranchCode, so branch 1's 10-digit accounts would read as another branch's): the daily deposit
+' starting data (branch 1001 working on 14-Dec-2026, daily deposit type 30), at a branch of four digits
+' entered as a copy of branch 1001 (the code reads an account's branch from the top of a 13-digit number,
+' gBranchCode, so branch 1001's 10-digit accounts would read as another branch's): the daily deposit
 ' scheme's control entered and passed; an agent with its SB collection account, passed; two daily deposit
 ' accounts mapped to it; the day's collection entered from the agent's list and passed by the checker;
 ' the agent's totals read back and the day's vouchers generated. The PPF parameters and the master a PPF
@@ -216,10 +216,9 @@ Public Class DailyDepositJobTests
         Return acno
     End Function
 
-    ' Branch Br (and head office 9999) entered once as copies of branch 1, admin's passing limits there;
+    ' Branch Br entered once as a copy of branch 1001, admin's passing limits there;
     ' savings accounts may take their first entry by transfer.
     Friend Shared Sub OpenBranch()
-        CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "DEPOSIT BRANCH", "DEP")
         SetPassingLimit(9, 100000D, Br)
         FirstEntryByTransfer()

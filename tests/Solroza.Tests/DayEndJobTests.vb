@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J26 branch day end, bank day end and day begin, run as the client runs them on the SQL Server
-' stand-in with the database folder's starting data (bank and branch 1 working on 14-Dec-2026).
+' stand-in with the database folder's starting data (bank and branch 1001 working on 14-Dec-2026).
 ' The day end runs on a branch of its own (26) with two transfer batches, one left unpassed; the
 ' day begin moves the whole bank past a holiday on 15-Dec, so that scenario puts the bank and the
 ' branches back on 14-Dec, open, when it ends, on the database of its own it runs on; so does the day
@@ -62,7 +62,7 @@ Public Class DayEndJobTests
     Private Shared Sub DayBeginScenario()
         Prepare()
         Dim lastTrn As New bBranchMaster
-        Assert.True(lastTrn.GetRecord(1))
+        Assert.True(lastTrn.GetRecord(1001))
         Try
             Dim passed As Integer = EnterBatch(60D)
             PassBatch(EnumClass.TransactionPassRejectEnum.Pass, passed)
@@ -105,14 +105,15 @@ Public Class DayEndJobTests
     Private Shared Sub MonthEndScenario()
         Prepare()
         Dim lastTrn As New bBranchMaster
-        Assert.True(lastTrn.GetRecord(1))
+        Assert.True(lastTrn.GetRecord(1001))
         Dim monthEnd As Date = #12/31/2026#
         Try
             Dim bank As New bBankParameters
             Assert.True(bank.GetRecord())
             bank.WorkingDate = monthEnd
             Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-            SetBranch(1, monthEnd, Nothing)
+            SetBranch(1001, monthEnd, Nothing)
+            SetBranch(9999, monthEnd, Nothing)
             SetBranch(Branch, monthEnd, Nothing)
             CloseBranch(monthEnd)
             SetBankLock(1)
@@ -148,7 +149,7 @@ Public Class DayEndJobTests
             Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
         Dim lastTrn As New bBranchMaster
-        Assert.True(lastTrn.GetRecord(1))
+        Assert.True(lastTrn.GetRecord(1001))
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
         Dim yearEnd As Date = CDate(bank.YearEndDate)
@@ -164,7 +165,8 @@ Public Class DayEndJobTests
             For m As Short = 1 To CShort(yearEnd.Month)
                 Call New dDayBegin().CreateMonthTrnTable(m, CShort(yearEnd.Year))
             Next
-            SetBranch(1, yearEnd, Nothing)
+            SetBranch(1001, yearEnd, Nothing)
+            SetBranch(9999, yearEnd, Nothing)
             SetBranch(Branch, yearEnd, Nothing)
             PassBatch(EnumClass.TransactionPassRejectEnum.Pass, EnterBatch(50D, PlHead, yearEnd))
             CloseBranch(yearEnd)
@@ -231,7 +233,8 @@ Public Class DayEndJobTests
         bank.WorkingDate = WorkingDate
         bank.SystemLock = 0
         Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        SetBranch(1, WorkingDate, lastTrnDate)
+        SetBranch(1001, WorkingDate, lastTrnDate)
+        SetBranch(9999, WorkingDate, lastTrnDate)
         SetBranch(Branch, WorkingDate, lastTrnDate)
         If newDate <> WorkingDate Then
             Dim db As New dDayBegin
@@ -250,11 +253,11 @@ Public Class DayEndJobTests
         Assert.True(br.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
-    ' Branch 26, a copy of branch 1 under its own code and grade 1 (the passing levels' grade).
+    ' Branch 26, a copy of branch 1001 under its own code and grade 1 (the passing levels' grade).
     Private Shared Sub OpenBranch()
         Dim br As New bBranchMaster
         If br.GetRecord(Branch) Then Return
-        Assert.True(br.GetRecord(1))
+        Assert.True(br.GetRecord(1001))
         br.Code = Branch
         br.Name = "DAY END BRANCH"
         br.AlphaCode = "DAYEND"

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
+' starting data (branch 1001 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
@@ -15,7 +15,7 @@ Public Class DepositJobTests
     Private Const Pattern As Short = 16
     Private Const Br As Integer = DailyDepositJobTests.Br
     Friend Const FundsHead As Double = 9999001001601
-    Private Const PayableHead As Double = 9999001001602
+    Private Const PayableHead As Double = 9999001001602 ' FD type 20's interest payable head (starting data)
 
     <Fact>
     Public Sub AnFDRatePatternGivesTheRateOfItsSlab()
@@ -51,13 +51,13 @@ Public Class DepositJobTests
     ' the receipt is in custody.
     Private Shared Sub OpeningScenario()
         EnterRatePattern()
-        Dim cust As Integer = NewCustomer(1, "USHA MENON", "MS")
+        Dim cust As Integer = NewCustomer(1001, "USHA MENON", "MS")
         For Each d In {New With {.Amount = 10000D, .Months = 12S, .Rate = 7.5D, .Maturity = 10750D},
                        New With {.Amount = 5000D, .Months = 6S, .Rate = 6D, .Maturity = 5150D}}
-            Dim fd As Double = OpenAccountAt(1, "USHA MENON", 20, cust, Checker(), True)
+            Dim fd As Double = OpenAccountAt(1001, "USHA MENON", 20, cust, Checker(), True)
             Dim dm As New bDepositMaster
             With dm
-                .BranchCode = 1 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
+                .BranchCode = 1001 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
                 .PeriodMonth = d.Months : .InterestPattern = Pattern : .Status = EnumClass.AccountStatusEnum.OpenAccount
                 .InterestRate = CDec(dm.FindRate(Pattern, WorkingDate, d.Amount, d.Months, 0))
                 .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2
@@ -92,9 +92,9 @@ Public Class DepositJobTests
     ' for 6 months and matures on 14-Jun-2027 with 10609.
     Private Shared Sub RenewalScenario()
         EnterRatePattern()
-        Dim fd As Double = OpenAccountAt(1, "SUDHA PAI", 20, NewCustomer(1, "SUDHA PAI", "MS"), Checker(), True)
+        Dim fd As Double = OpenAccountAt(1001, "SUDHA PAI", 20, NewCustomer(1001, "SUDHA PAI", "MS"), Checker(), True)
         Dim opened As Date = WorkingDate.AddMonths(-6)
-        Dim dm As New bDepositMaster With {.BranchCode = 1, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = opened,
+        Dim dm As New bDepositMaster With {.BranchCode = 1001, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = opened,
             .DateOfDeposit = opened, .PeriodMonth = 6, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
             .InterestRate = 6D, .MaturityDate = WorkingDate, .InterestIndicator = 2, .MaturityAmount = 10300D}
         Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -114,7 +114,7 @@ Public Class DepositJobTests
     ' A series of 100 FD receipts (after those of earlier runs) entered and passed by the checker; a
     ' range not starting on a number ending in 1 is refused by the code's check.
     Private Shared Sub StockScenario()
-        DailyDepositJobTests.OpenBranch() ' the passing is dated by head office (9999)
+        DailyDepositJobTests.OpenBranch()
         Dim start As Integer = New dFDStock().GetRecord(0, "select * from fdstock where series='J16'").Rows.Count * 100 + 1
         Dim bad As New bFDStock With {.Series = "J16", .StartingNo = start + 1, .EndingNo = start + 99, .Operator_Renamed = 1}
         Assert.False(bad.IsValid())
@@ -122,11 +122,11 @@ Public Class DepositJobTests
         Dim stock As New bFDStock With {.Series = "J16", .StartingNo = start, .EndingNo = start + 99, .Operator_Renamed = 1, .SchemeCode = 20}
         Assert.True(stock.IsValid(), stock.ErrorStr)
         Assert.True(stock.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1001, "J16", start + 50))
         Assert.True(stock.GetRecordBySeries_No("J16", start))
         Assert.True(New bFDStock().PassReject(stock.Auto_Renamed, Checker(), EnumClass.TransactionPassRejectEnum.Pass))
-        Assert.True(New bFDStock().CheckFDSTock(True, 1, "J16", start + 50))
-        Assert.False(New bFDStock().CheckFDSTock(True, 1, "J16", start + 100))
+        Assert.True(New bFDStock().CheckFDSTock(True, 1001, "J16", start + 50))
+        Assert.False(New bFDStock().CheckFDSTock(True, 1001, "J16", start + 100))
     End Sub
 
     <Fact>
@@ -167,8 +167,6 @@ Public Class DepositJobTests
         Next
         ' The month-end provision (30-Nov) of the FD interest run: the older FD's interest from its deposit
         ' date as the code computes it (the newer one is not yet due), the branch's total to the payable head.
-        OpenHead(PayableHead, "J16 FD INTEREST PAYABLE", Br)
-        OpenHead(PayableHead + 1, "J16 FD INTEREST PAID", Br)
         Dim provided As New Dictionary(Of Double, Decimal)
         Dim run As New bFDInterest With {.IsForProvision = True, .PartyEffect = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Br,
             .ToBranchCode = Br, .IntDate = #11/30/2026#, .WorkingDate = WorkingDate, .Operator_Renamed = 1}

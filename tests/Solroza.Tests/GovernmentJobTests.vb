@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J30 government business, run as the client runs it on the SQL Server stand-in with the database
-' folder's starting data (working date 14-Dec-2026), at a branch of four digits (a copy of branch 1):
+' folder's starting data (working date 14-Dec-2026), at a branch of four digits (a copy of branch 1001):
 ' OLTAS minor heads and pay natures, the income-tax sub-head collecting into its GL head, two tax
 ' challans collected in cash with their branch scroll numbers; a pension order on a pensioner's SB
 ' account, passed, and its month's pension credited; an electricity bill paid in cash.

@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J33 inter-branch, run as the client runs it on the SQL Server stand-in with the database folder's
-' starting data (working date 14-Dec-2026): two branches of four digits (copies of branch 1) with their
+' starting data (working date 14-Dec-2026): two branches of four digits (copies of branch 1001) with their
 ' HO accounts; a GL transfer of 1000 from branch A's head to branch B's, passed, acknowledged at both
 ' branches and posted by the day-end run; an IBIT entry of 500 originated and passed at A, answered and
 ' passed at B.
@@ -23,8 +23,6 @@ Public Class InterBranchJobTests
 
     Private Shared Sub InterBranchScenario()
         CreatePostingProcedures()
-        ' The day-end run posts on head office's working date (branch 9999).
-        CopyBranch(9999, "HEAD OFFICE", "HO")
         For Each br As Integer In {BrA, BrB}
             CopyBranch(br, "J33 BRANCH " & br, "J" & br)
             SetPassingLimit(9, 1000000D, br)

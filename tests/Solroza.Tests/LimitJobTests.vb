@@ -130,11 +130,10 @@ Public Class LimitJobTests
 
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
     ' sanction raised to cover it); it is dated with the head office's working date (branch 0 is read as
-    ' 9999, entered as a copy of branch 1 as RemittanceJobTests does).
+    ' 9999, the starting head office).
     Friend Shared Function BankCreditLine() As Integer
         Dim l As New bBankCreditLine
         If l.GetRecord(1) Then Return 1
-        CopyBranch(9999, "HEAD OFFICE", "HO", True)
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
         If bank.TotalLimitForSanction < 10000000D Then

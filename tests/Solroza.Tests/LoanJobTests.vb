@@ -10,8 +10,8 @@ Imports Solroza.Banking.CBS.Enums
 ' second call pays nothing; the first EMI repaid from SB,
 ' marked on the schedule with its interest/principal split and the principal due read back; a
 ' pre-closure of the rest entered.
-' The accounts are kept at branch 1019, a copy of branch 1: the code reads an account's branch from the
-' top of a 13-digit number (gBranchCode), and branch 1's shorter numbers make every voucher look
+' The accounts are kept at branch 1019, a copy of branch 1001: the code reads an account's branch from the
+' top of a 13-digit number (gBranchCode), and branch 1001's shorter numbers make every voucher look
 ' inter-branch.
 Public Class LoanJobTests
 
@@ -150,11 +150,11 @@ Public Class LoanJobTests
     Friend Shared Sub PassAccount(ByVal acno As Double)
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("j19loan") Then
-            user = New bUsers With {.AlphaCode = "j19loan", .Name = "J19 OFFICER", .BranchCode = 1, .LogInBranch = 1,
+            user = New bUsers With {.AlphaCode = "j19loan", .Name = "J19 OFFICER", .BranchCode = 1001, .LogInBranch = 1001,
                 .PassingLevel = 9, .ChangeFrequency = 30, .CreatedBy = 1}
             Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), user.ErrorStr)
             user.AuthorisedBy = 1
-            Assert.True(user.Pass(1))
+            Assert.True(user.Pass(1001))
             Assert.True(user.GetRecordbyAlphacode("j19loan"))
         End If
         Dim pass As New bAccounts With {.Supervisor = user.code, .AuthoNode = 3}

@@ -2,8 +2,8 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
-' J27 lockers and safe custody, run as the client runs it on the SQL Server stand-in (branch 1 working
-' on 14-Dec-2026): the bank's locker parameters and branch 1's rent for locker type J27 (entered once);
+' J27 lockers and safe custody, run as the client runs it on the SQL Server stand-in (branch 1001 working
+' on 14-Dec-2026): the bank's locker parameters and branch 1001's rent for locker type J27 (entered once);
 ' two lockers with their keys entered and passed; two customers each with a locker account (type 60)
 ' to whom a locker is allotted and the allotment passed; a visit to the locker room with the wrong and
 ' then the right password; an extra operation charged and passed; a waiting-list entry; an item taken
@@ -25,10 +25,10 @@ Public Class LockerJobTests
             Dim acno As Double = OpenLockerAccount(name, checker)
             Dim lockerNo As Integer = NewLocker(checker)
             Dim la As New bLockerAccount
-            Assert.True(la.AllotLocker(1, acno, LockerType, CShort(lockerNo), 1200D, 12, 1, WorkingDate, WorkingDate.AddYears(1)), la.ErrorStr)
-            Assert.True(la.PassLockerAllotment(1, acno, checker), la.ErrorStr)
+            Assert.True(la.AllotLocker(1001, acno, LockerType, CShort(lockerNo), 1200D, 12, 1, WorkingDate, WorkingDate.AddYears(1)), la.ErrorStr)
+            Assert.True(la.PassLockerAllotment(1001, acno, checker), la.ErrorStr)
             Dim locker As New bLocker
-            Assert.True(locker.GetRecord(1, LockerType, lockerNo, bLocker.eLockerStatus.eOccupied))
+            Assert.True(locker.GetRecord(1001, LockerType, lockerNo, bLocker.eLockerStatus.eOccupied))
             Assert.Equal(acno, locker.Acno)
             Assert.Equal(1S, locker.AllotAuthorised)
             Assert.True(la.GetRecord(acno))
@@ -36,18 +36,18 @@ Public Class LockerJobTests
             Assert.Equal(lockerNo, la.LockerNumber)
 
             ' A visit to the locker room: the wrong password is refused, the right one recorded.
-            Dim visit As New bLockerOperation With {.BranchCode = 1, .Acno = acno, .LockerType = LockerType, .LockerNumber = lockerNo,
+            Dim visit As New bLockerOperation With {.BranchCode = 1001, .Acno = acno, .LockerType = LockerType, .LockerNumber = lockerNo,
                 .TrnDate = WorkingDate, .InTime = WorkingDate.AddHours(11), .OperatedBy = name, .Operator_Renamed = 1, .strPassword = "WRONG"}
             Assert.False(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.Equal(visit.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1068") & "|", visit.ErrorStr)
             visit.strPassword = "J27KEY"
             Assert.True(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-            Assert.Equal(1, visit.GetList(1, acno).Rows.Count)
+            Assert.Equal(1, visit.GetList(1001, acno).Rows.Count)
 
             ' An extra operation entered on the locker's charges (free, so no voucher) and passed by the
             ' checker, not by its maker; the locker account counts it.
             Dim charge As New bLockerOperationCharges With {.LockerAcno = acno, .LockerType = LockerType, .LockerNumber = lockerNo,
-                .DebitAcno = acno, .TrnDate = WorkingDate, .BranchCode = 1, .CrDr = EnumClass.TransactionNatureEnum.Debit, .AdditionalOpr = 1,
+                .DebitAcno = acno, .TrnDate = WorkingDate, .BranchCode = 1001, .CrDr = EnumClass.TransactionNatureEnum.Debit, .AdditionalOpr = 1,
                 .Particulars = "EXTRA OPERATION", .OperatorId = 1, .EntryTime = WorkingDate, .EntryNode = 3}
             Dim chargeNo As Integer = 1
             Do While New bLockerOperationCharges().GetRecord(chargeNo) : chargeNo += 1 : Loop
@@ -62,21 +62,21 @@ Public Class LockerJobTests
 
         ' A waiting-list entry for the same type, numbered after the branch's last one.
         Dim entry As Integer = 1
-        Do While New bLockerWaiting().GetRecord(1, entry) : entry += 1 : Loop
-        Dim wait As New bLockerWaiting With {.BranchCode = 1, .EnterDate = WorkingDate, .IsCustomer = 0, .TypeOfLocker = LockerType,
+        Do While New bLockerWaiting().GetRecord(1001, entry) : entry += 1 : Loop
+        Dim wait As New bLockerWaiting With {.BranchCode = 1001, .EnterDate = WorkingDate, .IsCustomer = 0, .TypeOfLocker = LockerType,
             .requireUpTo = WorkingDate.AddMonths(3), .Name = "KIRAN DESAI", .CityCode = 1, .Mobile = "9800000027", .allocateOn = WorkingDate.AddMonths(3)}
         Assert.True(wait.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim listed As New bLockerWaiting
-        Assert.True(listed.GetRecord(1, entry))
+        Assert.True(listed.GetRecord(1001, entry))
         Assert.Equal("KIRAN DESAI", listed.Name)
 
         ' An item in safe custody on a locker account, received under two officers and passed.
-        Dim custody As New bSafeCustody With {.BranchCode = 1, .ReceiptDate = WorkingDate, .AcNo = OpenLockerAccount("NIRMAL SETH", checker),
+        Dim custody As New bSafeCustody With {.BranchCode = 1001, .ReceiptDate = WorkingDate, .AcNo = OpenLockerAccount("NIRMAL SETH", checker),
             .ContentType = 1, .ContentQty = 2, .ContentDescr = "SEALED ENVELOPES", .Supervisor1 = 1, .Supervisor2 = checker, .Operator1 = 1}
         Assert.True(custody.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), custody.ErrorStr)
-        Assert.True(New bSafeCustody().Pass(1, custody.ReceiptNo, checker, 3))
+        Assert.True(New bSafeCustody().Pass(1001, custody.ReceiptNo, checker, 3))
         Dim kept As New bSafeCustody
-        Assert.True(kept.GetRecord(1, custody.ReceiptNo))
+        Assert.True(kept.GetRecord(1001, custody.ReceiptNo))
         Assert.Equal(1S, CShort(kept.Authorised))
         Assert.Equal(2, CInt(kept.ContentQty))
     End Sub
@@ -141,10 +141,10 @@ Public Class LockerJobTests
         Assert.Equal(income + 2400D, Balance(RentHead, True))
     End Sub
 
-    ' The bank's locker parameters and a branch's terms (branch 1 unless told) for type J27: the branch
+    ' The bank's locker parameters and a branch's terms (branch 1001 unless told) for type J27: the branch
     ' row is entered in the bulk form without rent (a rent change writes history under a web session
     ' only), then its rent set.
-    Private Shared Sub SetLockerParameters(Optional ByVal b As Integer = 1)
+    Private Shared Sub SetLockerParameters(Optional ByVal b As Integer = 1001)
         Dim par As New bLockerParameter
         If Not par.GetRecord() Then
             par.RentRoundOff = 1 : par.NoOfFreeOpr = 12 : par.AllowedRentReceiveCash = 1
@@ -161,7 +161,7 @@ Public Class LockerJobTests
     End Sub
 
     ' The next free locker number of the type, entered with its party and bank keys and passed.
-    Private Shared Function NewLocker(ByVal checker As Integer, Optional ByVal b As Integer = 1) As Integer
+    Private Shared Function NewLocker(ByVal checker As Integer, Optional ByVal b As Integer = 1001) As Integer
         Dim no As Integer = 1
         Do While New bLocker().GetRecord(b, LockerType, no, bLocker.eLockerStatus.eVacant) OrElse
                  New bLocker().GetRecord(b, LockerType, no, bLocker.eLockerStatus.eOccupied)
@@ -175,8 +175,8 @@ Public Class LockerJobTests
         Return no
     End Function
 
-    ' An authorised customer with a passed locker account (type 60, at branch 1 unless told) and its locker-account row.
-    Private Shared Function OpenLockerAccount(ByVal name As String, ByVal checker As Integer, Optional ByVal br As Integer = 1) As Double
+    ' An authorised customer with a passed locker account (type 60, at branch 1001 unless told) and its locker-account row.
+    Private Shared Function OpenLockerAccount(ByVal name As String, ByVal checker As Integer, Optional ByVal br As Integer = 1001) As Double
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual,
             .BranchCode = br, .TITLE = "MR", .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1}

@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J01 users and login and J02 bank, branch and calendar set-up, run as the client runs them on the SQL
-' Server stand-in with the database folder's starting data (bank, branch 1 on 14-Dec-2026, user admin,
+' Server stand-in with the database folder's starting data (bank, branch 1001 on 14-Dec-2026, user admin,
 ' menus 1-2).
 Public Class OrganisationJobTests
 
@@ -14,7 +14,7 @@ Public Class OrganisationJobTests
     Private Shared Sub LoginScenario()
         Dim user As New bUsers
         Assert.True(user.GetRecordbyAlphacode("admin"))
-        user.LogInBranch = 1
+        user.LogInBranch = 1001
         Assert.Equal(EnumClass.LoginStatusEnum.cIncorrectPassword, user.DoLogin("wrong", 3S))
         Assert.Equal(user.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0014"), user.ErrorStr)
         Assert.Equal(EnumClass.LoginStatusEnum.cSuccess, user.DoLogin("Admin@123", 3S))
@@ -40,32 +40,32 @@ Public Class OrganisationJobTests
             no += 1
         End While
         Dim user As New bUsers With {.AlphaCode = "teller" & no, .Name = "TELLER " & no, .Designation = "CLERK",
-            .IdentityNumber = "T" & no, .BranchCode = 1, .LogInBranch = 1, .PassingLevel = 3, .ChangeFrequency = 30,
+            .IdentityNumber = "T" & no, .BranchCode = 1001, .LogInBranch = 1001, .PassingLevel = 3, .ChangeFrequency = 30,
             .CreatedBy = "1", .Password = "Teller@123"}
         Assert.True(user.IsValid(False), user.ErrorStr)
         Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
-        Dim login As New bUsers With {.LogInBranch = 1}
+        Dim login As New bUsers With {.LogInBranch = 1001}
         Assert.True(login.GetRecordbyAlphacode("teller" & no))
         Assert.Equal(EnumClass.LoginStatusEnum.cUnauthorised, login.DoLogin("Teller@123", 3S))
         Assert.Equal(login.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0247"), login.ErrorStr)
         ' The same alpha code again is refused.
         Dim twin As New bUsers With {.AlphaCode = "teller" & no, .Name = "TWIN", .Designation = "CLERK", .IdentityNumber = "T",
-            .BranchCode = 1, .LogInBranch = 1, .ChangeFrequency = 30}
+            .BranchCode = 1001, .LogInBranch = 1001, .ChangeFrequency = 30}
         Assert.False(twin.IsValid(False))
         Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0024") & "|", twin.ErrorStr)
 
         login.AuthorisedBy = CStr(supervisor)
-        Assert.True(login.Pass(1))
+        Assert.True(login.Pass(1001))
 
         Dim term As New bTerminals
-        Dim node As Short = term.GetTerminalNo("TELLER-PC" & no, 1)
+        Dim node As Short = term.GetTerminalNo("TELLER-PC" & no, 1001)
         Assert.True(term.GetRecord(node))
         term.USERCODE1 = login.code : term.Attached = 1 : term.AttachedBy = 1 : term.Level = 3
         Assert.True(term.IsValid(), term.ErrorStr)
         Assert.True(term.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
 
-        Dim teller As New bUsers With {.LogInBranch = 1}
+        Dim teller As New bUsers With {.LogInBranch = 1001}
         Assert.True(teller.GetRecordbyAlphacode("teller" & no))
         Assert.Equal(1S, teller.Authorised)
         Assert.Equal(EnumClass.LoginStatusEnum.cIncorrectPassword, teller.DoLogin("teller@123", node))
@@ -101,7 +101,7 @@ Public Class OrganisationJobTests
 
 
     <Fact>
-    Public Sub BankAndBranchOneAreReadBack()
+    Public Sub BankAndTheStartingBranchAreReadBack()
         Client.Run(AddressOf BankScenario)
     End Sub
 
@@ -110,7 +110,7 @@ Public Class OrganisationJobTests
         Assert.True(bank.GetRecord())
         Assert.Equal(#12/14/2026#, bank.WorkingDate)
         Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
+        Assert.True(branch.GetRecord(1001))
         Assert.Equal(#12/14/2026#, branch.WorkingDate)
     End Sub
 
@@ -121,16 +121,8 @@ Public Class OrganisationJobTests
 
     ' Zone, region, state and city found by name or entered; branch 2 entered once and modified on
     ' every run (the change is logged); its departments, Sunday offs and a program option.
-    ' Branch 1 stays the working branch of the other jobs.
+    ' Branch 1001 stays the working branch of the other jobs.
     Private Shared Sub MastersScenario()
-        ' The head office (branch 9999) first, as ChequeJobTests enters it: the bank-wide masters date
-        ' their change history by its working date.
-        Dim ho As New bBranchMaster
-        If Not ho.GetRecord(9999) Then
-            Assert.True(ho.GetRecord(1))
-            ho.Code = 9999 : ho.Name = "HEAD OFFICE" : ho.AlphaCode = "HO"
-            Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        End If
         Dim zone As Short = CodeOf(Function() New bZones().GetList(EnumClass.myListOptions.AllRecords), "J02 ZONE",
             Function() New bZones With {.Name = "J02 ZONE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim region As Short = CodeOf(Function() New bRegions().GetList(EnumClass.myListOptions.AllRecords), "J02 REGION",
@@ -215,18 +207,18 @@ Public Class OrganisationJobTests
         Dim cal As New bCalender
         cal.HolidayCode = 1
         cal.HolidayDate = #12/25/2026#
-        Assert.True(cal.IsValid("1|", #12/25/2026#, 1))
-        Assert.True(cal.MarkHolidays("1"))
+        Assert.True(cal.IsValid("1001|", #12/25/2026#, 1))
+        Assert.True(cal.MarkHolidays("1001"))
 
         Dim check As New bCalender
-        Assert.False(check.IsValid("1|", #12/25/2026#, 1))
+        Assert.False(check.IsValid("1001|", #12/25/2026#, 1))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0121") & "|", check.ErrorStr)
-        Assert.True(check.GetRecordByHolidayDate(1, #12/25/2026#))
+        Assert.True(check.GetRecordByHolidayDate(1001, #12/25/2026#))
         Assert.Equal(1S, check.HolidayCode)
-        Assert.False(check.GetRecordByHolidayDate(1, #12/26/2026#))
+        Assert.False(check.GetRecordByHolidayDate(1001, #12/26/2026#))
 
-        Assert.True(check.DeleteHoliday("1", #12/25/2026#))
-        Assert.False(New bCalender().GetRecordByHolidayDate(1, #12/25/2026#))
+        Assert.True(check.DeleteHoliday("1001", #12/25/2026#))
+        Assert.False(New bCalender().GetRecordByHolidayDate(1001, #12/25/2026#))
     End Sub
 
 End Class

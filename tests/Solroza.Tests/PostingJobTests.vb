@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J07 voucher posting and authorisation, run as the client runs it on the SQL Server stand-in with the
-' database folder's starting data (branch 1 working on 14-Dec-2026, user admin at passing level 9):
+' database folder's starting data (branch 1001 working on 14-Dec-2026, user admin at passing level 9):
 ' transfer batches between two GL heads of type 1, entered, passed, rejected or deleted as a batch.
 Public Class PostingJobTests
 
@@ -29,7 +29,7 @@ Public Class PostingJobTests
         Dim rejected As Integer = EnterBatch(45D)
         ' A third batch is deleted unpassed: its shadow amounts go back.
         Dim del As New bDailyTransactions
-        Assert.True(del.DeleteTransferBatch(1, EnterBatch(20D), WorkingDate, 0, 1, 3), del.ErrorStr)
+        Assert.True(del.DeleteTransferBatch(1001, EnterBatch(20D), WorkingDate, 0, 1, 3), del.ErrorStr)
         Dim dr1 As New bGLPL, cr1 As New bGLPL
         dr1.GetRecord(DrHead) : cr1.GetRecord(CrHead)
         Assert.Equal(dr0.ShadowDr + 345D, dr1.ShadowDr)
@@ -37,18 +37,18 @@ Public Class PostingJobTests
         Assert.Equal(cr0.ClearBalance, cr1.ClearBalance)
 
         ' A voucher of no amount is refused by the code's own check.
-        Dim nil As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 0D, "J07 TRANSFER")
+        Dim nil As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 0D, "J07 TRANSFER")
         Assert.False(nil.IsValid())
         Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
 
         Dim autho As New bDailyTransactions
         autho.Supervisor = 1
         autho.AuthorisationNode = 3
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, passed, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, passed, 1001), autho.ErrorStr)
         autho = New bDailyTransactions
         autho.Supervisor = 1
         autho.AuthorisationNode = 3
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, rejected, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, rejected, 1001), autho.ErrorStr)
 
         Dim dr2 As New bGLPL, cr2 As New bGLPL
         dr2.GetRecord(DrHead) : cr2.GetRecord(CrHead)
@@ -57,8 +57,39 @@ Public Class PostingJobTests
         Assert.Equal(dr0.ShadowDr, dr2.ShadowDr)
         Assert.Equal(cr0.ShadowCr, cr2.ShadowCr)
         Dim branchCopy As New bBranchGLPL
-        Assert.True(branchCopy.GetRecord(1, CrHead))
+        Assert.True(branchCopy.GetRecord(1001, CrHead))
         Assert.Equal(cr2.ClearBalance, branchCopy.ClosingBalance)
+    End Sub
+
+    <Fact>
+    Public Sub ATransferToAnSbAccountOfTheStartingBranchIsValidAndPassedByASecondUser()
+        Client.Run(AddressOf SbTransferScenario)
+    End Sub
+
+    ' An SB account of the starting branch opened as examples/OpenAccount opens it (branch, type and serial:
+    ' 1001 010 nnnnnn) and passed; Dr a GL head / Cr the account as one transfer scroll, both legs valid,
+    ' passed by the checker (not their maker, admin): the account's balance moves by the amount.
+    Private Shared Sub SbTransferScenario()
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J07 TRANSFER DEBITS")
+        FirstEntryByTransfer()
+        Dim checker As Integer = ClientSetup.Checker()
+        SetPassingLimit(1, 100000D)
+        Dim acno As Double = OpenAccountAt(1001, "KAVITA MENON", supervisor:=checker)
+        Assert.Equal(1001010L, CLng(acno) \ 1000000L)
+
+        Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 250D, "J07 SB TRANSFER")
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(1001, acno, EnumClass.TransactionNatureEnum.Credit, 250D, "J07 SB TRANSFER")
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Assert.Equal(0D, Balance(acno))
+        Dim autho As New bDailyTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
+        Assert.Equal(250D, Balance(acno))
     End Sub
 
     <Fact>
@@ -69,7 +100,7 @@ Public Class PostingJobTests
     Private Shared Sub LockedBranchScenario()
         SetBranchLock(1)
         Try
-            Dim v As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
+            Dim v As bDailyTransactions = Voucher(1001, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
             Assert.False(v.IsValid())
             Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0015") & "|", v.ErrorStr)
         Finally
@@ -83,7 +114,7 @@ Public Class PostingJobTests
     End Sub
 
     Private Shared Sub OtherDateScenario()
-        Dim v As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
+        Dim v As bDailyTransactions = Voucher(1001, CrHead, EnumClass.TransactionNatureEnum.Credit, 10D, "J07 TRANSFER")
         v.TrnDate = WorkingDate.AddDays(1)
         Assert.False(v.IsValid())
         Assert.Equal(v.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0017") & "|", v.ErrorStr)
@@ -94,10 +125,10 @@ Public Class PostingJobTests
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
-        Dim dr As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J07 TRANSFER")
+        Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J07 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J07 TRANSFER")
+        Dim cr As bDailyTransactions = Voucher(1001, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J07 TRANSFER")
         cr.ScrollID = dr.ScrollID
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
@@ -108,7 +139,7 @@ Public Class PostingJobTests
 
     Private Shared Sub SetBranchLock(ByVal value As Short)
         Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(1))
+        Assert.True(branch.GetRecord(1001))
         branch.SystemLock = value
         Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub

@@ -3,8 +3,8 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J13 remittances, run as the client runs them on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026): the DD payable head with its remittance parameters,
-' a range of DD leaves taken into HO stock, sent to branch 1 and received; two drafts issued from an SB
+' starting data (branch 1001 working on 14-Dec-2026): the DD payable head with its remittance parameters,
+' a range of DD leaves taken into HO stock, sent to branch 1001 and received; two drafts issued from an SB
 ' account by transfer and passed, the first paid, the second reported lost; two more cancelled.
 Public Class RemittanceJobTests
 
@@ -14,7 +14,7 @@ Public Class RemittanceJobTests
     Private Const POHead As Double = 9999001001303
     Private Const Series As String = "J13"
     ' The code reads an account's branch from the top of a 13-digit number (gBranchCode), so the drafts
-    ' are issued at a branch of four digits, entered once as a copy of branch 1.
+    ' are issued at a branch of four digits, entered once as a copy of branch 1001.
     Private Const Br As Integer = 1013
 
     <Fact>
@@ -24,7 +24,6 @@ Public Class RemittanceJobTests
 
     Private Shared Sub DraftScenario()
         CreatePostingProcedures()
-        CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "J13 BRANCH", "J13")
         SetPassingLimit(9, 100000D, Br)
         OpenHead(DDHead, "J13 DRAFTS PAYABLE", Br)
@@ -69,8 +68,8 @@ Public Class RemittanceJobTests
         Assert.Equal(5000D, amount)
         Assert.Equal("KIRAN TRADERS", issued.Favouring)
 
-        ' The first draft is paid at branch 1, on which it is drawn.
-        Dim paid As New bDDPaid With {.BranchCode = 1, .Acno = DDHead, .AlphaCode = Series, .InstrumentNumber = first,
+        ' The first draft is paid at branch 1001, on which it is drawn.
+        Dim paid As New bDDPaid With {.BranchCode = 1001, .Acno = DDHead, .AlphaCode = Series, .InstrumentNumber = first,
             .RemitBranchCode = Br, .Amount = 5000D, .PaidDate = WorkingDate}
         Assert.True(paid.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim check As New bDDPaid
@@ -78,18 +77,18 @@ Public Class RemittanceJobTests
         Assert.Equal(5000D, check.Amount)
         Assert.False(New bDDPaid().GetRecordForDDNo(Br, Series, first + 1))
 
-        ' The second is reported lost at branch 1; an entry without the branch where it was lost is refused.
+        ' The second is reported lost at branch 1001; an entry without the branch where it was lost is refused.
         Dim lost As New bDraftLost With {.BranchCode = Br, .alphaseries = Series, .InstrumentNumber = first + 1, .Amount = 5000D,
             .Favouring = "KIRAN TRADERS", .IssueDate = WorkingDate, .TransactionDate = WorkingDate, .LostDate = WorkingDate, .DebitAcno = sb,
             .OperationType = EnumClass.RemitTransOperationType.IS_LD, .DDBCType = EnumClass.RemittanceParam.III_DDBearerCert, .Operator_Renamed = 1}
         Assert.False(lost.IsValid())
         Assert.Equal(lost.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0604"), lost.ErrorStr)
-        lost.ErrorStr = "" : lost.LostBranchCode = 1
+        lost.ErrorStr = "" : lost.LostBranchCode = 1001
         Assert.True(lost.IsValid(), lost.ErrorStr)
         Assert.True(lost.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), lost.ErrorStr)
         Dim back As New bDraftLost With {.OperationType = EnumClass.RemitTransOperationType.IS_LD}
         Assert.True(back.GetRecord(Series, first + 1, EnumClass.RemittanceParam.III_DDBearerCert))
-        Assert.Equal(1S, back.LostBranchCode)
+        Assert.Equal(1001S, back.LostBranchCode)
         Assert.Equal(5000D, back.Amount)
         Dim marked As New bTrnRemitDetails
         Assert.True(marked.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first + 1, WorkingDate, amount))
@@ -105,7 +104,6 @@ Public Class RemittanceJobTests
     ' refunds the amount to the account and marks the draft); a second cancellation of one is refused.
     Private Shared Sub CancelScenario()
         CreatePostingProcedures()
-        CopyBranch(9999, "HEAD OFFICE", "HO")
         CopyBranch(Br, "J13 BRANCH", "J13")
         SetPassingLimit(9, 100000D, Br)
         OpenHead(DDHead, "J13 DRAFTS PAYABLE", Br)
@@ -224,7 +222,7 @@ Public Class RemittanceJobTests
         End If
     End Sub
 
-    ' Ten new DD leaves (after those of earlier runs) into HO stock, passed, sent to branch 1 and
+    ' Ten new DD leaves (after those of earlier runs) into HO stock, passed, sent to branch 1001 and
     ' received there; gives the first leaf.
     Private Shared Function DraftStock() As Integer
         Dim start As Integer = New dDDPOStock().GetRecord(0, "select * from ddpostock where series='" & Series & "'").Rows.Count * 10 + 1
@@ -248,7 +246,7 @@ Public Class RemittanceJobTests
     ' The draft's details as the client's DD issue screen fills them.
     Private Shared Function Draft(ByVal number As Integer, ByVal favouring As String) As bTrnRemitDetails
         Return New bTrnRemitDetails With {.InstrumentAlpha = Series, .InstrumentNumber = number, .Favouring = favouring,
-            .RemmiterName = "ASHA RAO", .RemBranchCode = 1, .ModuleType = EnumClass.ModuleTypesEnum.DemandDraft}
+            .RemmiterName = "ASHA RAO", .RemBranchCode = 1001, .ModuleType = EnumClass.ModuleTypesEnum.DemandDraft}
     End Function
 
     ' Dr one account / Cr the other as one transfer scroll; a draft makes the credit a DD voucher, other

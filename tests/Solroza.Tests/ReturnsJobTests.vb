@@ -2,7 +2,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J34 budget and KPI, J36 CMS collections and J35 passbook, statement and voucher reprint log, run as
-' the client runs them on the SQL Server stand-in with the database folder's starting data (branch 1,
+' the client runs them on the SQL Server stand-in with the database folder's starting data (branch 1001,
 ' user admin = 1).
 Public Class ReturnsJobTests
 
@@ -21,7 +21,7 @@ Public Class ReturnsJobTests
         Assert.True(groupBack.GetRecord(groupId))
         Assert.Equal("OFFICE EXPENSES", groupBack.BudgetGroupName)
 
-        ' Two heads of the group, each budgeted for 2027 at branch 1.
+        ' Two heads of the group, each budgeted for 2027 at branch 1001.
         Dim heads As New List(Of Integer)
         For Each item In {Tuple.Create("STATIONERY", 120000D), Tuple.Create("ELECTRICITY", 480000D)}
             Dim head As New bBudgetMaster
@@ -32,7 +32,7 @@ Public Class ReturnsJobTests
 
             Dim prop As New bBudgetPraposal
             prop.BudgetDetailId = prop.GetNextAutoNo()
-            prop.BranchCode = 1 : prop.BudgetYear = 2027 : prop.BudgetId = headId
+            prop.BranchCode = 1001 : prop.BudgetYear = 2027 : prop.BudgetId = headId
             prop.PrevYearBudget = item.Item2 - 20000D : prop.CurrYearApprovedBudget = item.Item2
             prop.IncreaseDecrease = 20000D : prop.PlusMinus = 0 : prop.IncreaseDecreaseReason = "NEW BRANCH"
             prop.NextYearEstimatedBudget = item.Item2 + 20000D : prop.Opr = 1 : prop.EntryDate = #12/14/2026#
@@ -42,11 +42,11 @@ Public Class ReturnsJobTests
         Assert.Equal(heads, list.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("BudgetId"))).ToList())
 
         Dim back As New bBudgetPraposal
-        Assert.True(back.GetRecord(2027, 1, heads(1)))
+        Assert.True(back.GetRecord(2027, 1001, heads(1)))
         Assert.Equal(480000D, CDec(back.CurrYearApprovedBudget))
         Assert.Equal(500000D, CDec(back.NextYearEstimatedBudget))
         Assert.Equal("NEW BRANCH", back.IncreaseDecreaseReason)
-        Assert.False(New bBudgetPraposal().GetRecord(2028, 1, heads(1)))
+        Assert.False(New bBudgetPraposal().GetRecord(2028, 1001, heads(1)))
 
         ' A deleted head leaves the group's list; the group itself leaves the list of groups.
         Call New bBudgetMaster().DeleteBudget(heads(0))
@@ -88,7 +88,7 @@ Public Class ReturnsJobTests
         ' The agent is a corporate customer of the bank (J05).
         Dim custNo As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = custNo, .CustomerBaseType = EnumClass.CustomerTypesEnum.Corporate,
-            .CustomerType = EnumClass.CustomerTypesEnum.Corporate - 4S, .BranchCode = 1, .Name = "SWIFT COURIERS", .OpenDate = #12/14/2026#, .OperatorID = 1}
+            .CustomerType = EnumClass.CustomerTypesEnum.Corporate - 4S, .BranchCode = 1001, .Name = "SWIFT COURIERS", .OpenDate = #12/14/2026#, .OperatorID = 1}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
         Dim agent As New bCMSCollAgentMast
@@ -111,7 +111,7 @@ Public Class ReturnsJobTests
         ' Two days' collections: cash, then cash and clearing; both wait for authorisation.
         Dim batches As New List(Of Integer)
         For Each day As Date In {#12/14/2026#, #12/15/2026#}
-            Dim coll As New bCMSDailyCollection With {.BranchCode = 1, .CurrencyCode = "inr", .CollAgentCode = agentNo,
+            Dim coll As New bCMSDailyCollection With {.BranchCode = 1001, .CurrencyCode = "inr", .CollAgentCode = agentNo,
                 .PickupPointCode = pointNo, .CollDate = day, .CashVouchers = 4, .CashAmount = 10000D,
                 .EntryOpr = 1, .EntryNode = 3, .EntryDate = #12/14/2026#}
             If day = #12/15/2026# Then coll.ClgVouchers = 2 : coll.ClgAmount = 7500D
@@ -119,7 +119,7 @@ Public Class ReturnsJobTests
             Assert.True(coll.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             batches.Add(coll.BatchID)
         Next
-        Dim pending = New bCMSDailyCollection().GetUnAuthoEntryList(1).Rows.Cast(Of DataRow).Where(Function(r) CInt(r("CollAgent")) = agentNo)
+        Dim pending = New bCMSDailyCollection().GetUnAuthoEntryList(1001).Rows.Cast(Of DataRow).Where(Function(r) CInt(r("CollAgent")) = agentNo)
         Assert.Equal(batches, pending.Select(Function(r) CInt(r("BatchID"))).ToList())
         Assert.Equal("SWIFT COURIERS", pending.First()("AgentName"))
 
@@ -136,7 +136,7 @@ Public Class ReturnsJobTests
         Assert.Equal(2S, back.EntrySpr)
         Assert.Equal("INR", back.CurrencyCode)
         Assert.Equal(7500D, back.ClgAmount)
-        Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1).Select("CollAgent = " & agentNo).Length)
+        Assert.Equal(0, New bCMSDailyCollection().GetUnAuthoEntryList(1001).Select("CollAgent = " & agentNo).Length)
     End Sub
 
     <Fact>
@@ -145,8 +145,8 @@ Public Class ReturnsJobTests
     End Sub
 
     Private Shared Sub StatementScenario()
-        Dim acno As Double = OpenAccountAt(1, "LATA IYER", 10, NewCustomer(1, "LATA IYER", "MS"), Checker(), processOver:=False)
-        Dim book As New bPassBook With {.BranchCode = 1, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
+        Dim acno As Double = OpenAccountAt(1001, "LATA IYER", 10, NewCustomer(1001, "LATA IYER", "MS"), Checker(), processOver:=False)
+        Dim book As New bPassBook With {.BranchCode = 1001, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
             .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
         Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
@@ -165,19 +165,19 @@ Public Class ReturnsJobTests
         OpenHead(DrHead, "J35 SALARIES PAYABLE")
         OpenHead(CrHead, "J35 SALARY CLEARING")
         SetPassingLimit(9, 100000D)
-        Dim dr As bDailyTransactions = Voucher(1, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D, "J35 SALARY")
+        Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D, "J35 SALARY")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         For Each amount As Decimal In {100D, 200D, 300D}
-            Dim cr As bDailyTransactions = Voucher(1, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J35 SALARY")
+            Dim cr As bDailyTransactions = Voucher(1001, CrHead, EnumClass.TransactionNatureEnum.Credit, amount, "J35 SALARY")
             cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
             Assert.True(cr.IsValid(), cr.ErrorStr)
             Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Next
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
 
-        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1, WorkingDate, CLng(CrHead), CLng(CrHead), WorkingDate, WorkingDate, 0, False, 3, False, 0, 1)
+        Dim stmt As DataTable = New bPartyStatement().GetPartyStatementForDab(1001, WorkingDate, CLng(CrHead), CLng(CrHead), WorkingDate, WorkingDate, 0, False, 3, False, 0, 1)
         Dim rows = stmt.Rows.Cast(Of DataRow).ToList()
         Dim amounts = rows.Select(Function(r) CDec(r("Amount"))).ToList()
         Assert.Equal({100D, 200D, 300D}, amounts.Distinct().OrderBy(Function(a) a).ToArray())
@@ -211,11 +211,11 @@ Public Class ReturnsJobTests
     ' An inspection of an account entered by admin waits in the account's list, is passed by the
     ' checker and then gives its customer a negative inspection status; a second one is rejected.
     Private Shared Sub InspectionScenario()
-        Dim cust As Integer = NewCustomer(1, "RAJ KUMAR", customerType:=1)
+        Dim cust As Integer = NewCustomer(1001, "RAJ KUMAR", customerType:=1)
         Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "RAJ KUMAR", 0)
         Dim supervisor As Integer = Checker()
         For Each finding As Short In {2S, 1S}
-            Dim entry As New bInspectionTransaction With {.BranchCode = 1, .Acno = ac.AcNo, .CustNo = cust, .LimitNo = 1,
+            Dim entry As New bInspectionTransaction With {.BranchCode = 1001, .Acno = ac.AcNo, .CustNo = cust, .LimitNo = 1,
                 .DoneBy = "BRANCH AUDIT", .Remark1 = "STOCK CHECKED", .InspectionDate = #12/14/2026#, .Status = finding, .Operator_Renamed = 1}
             Assert.True(entry.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Next
@@ -247,29 +247,29 @@ Public Class ReturnsJobTests
         Dim file As String = "SAL" & Now.Ticks
         Dim staff As New Dictionary(Of Double, Decimal)
         For Each item In {Tuple.Create("MEERA NAIR", 25000D), Tuple.Create("JOHN DSOUZA", 31000D)}
-            Dim ac As bAccounts = AccountJobTests.OpenSb(NewCustomer(1, item.Item1, customerType:=1), item.Item1, 0)
+            Dim ac As bAccounts = AccountJobTests.OpenSb(NewCustomer(1001, item.Item1, customerType:=1), item.Item1, 0)
             Dim pass As New bAccounts With {.Supervisor = supervisor, .AuthoNode = 3}
             Assert.True(pass.Pass(ac.AcNo), pass.ErrorStr)
             Dim sal As New bStaffSalary With {.IsNewAcc = True, .AcNo = CStr(ac.AcNo), .Name = item.Item1, .Salary = item.Item2,
-                .TrnDate = WorkingDate, .FileName = file, .FileType = 1, .Oprator = 1, .BranchCode = 1, .DebitAcno = SalaryHead}
+                .TrnDate = WorkingDate, .FileName = file, .FileType = 1, .Oprator = 1, .BranchCode = 1001, .DebitAcno = SalaryHead}
             Assert.True(sal.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             staff.Add(ac.AcNo, item.Item2)
         Next
-        Dim waiting As DataTable = New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1, file)
+        Dim waiting As DataTable = New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1001, file)
         Assert.Equal(staff.Keys.ToList(), waiting.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AccountNo"))).ToList())
 
-        Dim dr As bDailyTransactions = Voucher(1, SalaryHead, EnumClass.TransactionNatureEnum.TransferDebit, staff.Values.Sum(), "J35 SALARY")
+        Dim dr As bDailyTransactions = Voucher(1001, SalaryHead, EnumClass.TransactionNatureEnum.TransferDebit, staff.Values.Sum(), "J35 SALARY")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         For Each row As DataRow In waiting.Rows
-            Dim cr As bDailyTransactions = Voucher(1, CDbl(row("AccountNo")), EnumClass.TransactionNatureEnum.Credit, CDec(row("Salary")), "J35 SALARY")
+            Dim cr As bDailyTransactions = Voucher(1001, CDbl(row("AccountNo")), EnumClass.TransactionNatureEnum.Credit, CDec(row("Salary")), "J35 SALARY")
             cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
             Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Next
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
-        Assert.True(New bStaffSalary().UpdateUnAuthoByFileName(1, supervisor, 1, file))
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
+        Assert.True(New bStaffSalary().UpdateUnAuthoByFileName(1, supervisor, 1001, file))
 
-        Assert.Equal(0, New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1, file).Rows.Count)
+        Assert.Equal(0, New bStaffSalary().GetRSUnAuthoByFileName(1, supervisor, 1001, file).Rows.Count)
         For Each item In staff
             Dim back As New bStaffSalary
             Assert.True(back.GetRecord(CLng(item.Key), WorkingDate, 1))
@@ -282,7 +282,7 @@ Public Class ReturnsJobTests
 
         ' A salary line of no amount is refused by the code's own check.
         Dim nil As New bStaffSalary
-        Assert.False(nil.IsValidSalary(Voucher(1, staff.Keys.First(), EnumClass.TransactionNatureEnum.Credit, 0D, "J35 SALARY"), False, 9))
+        Assert.False(nil.IsValidSalary(Voucher(1001, staff.Keys.First(), EnumClass.TransactionNatureEnum.Credit, 0D, "J35 SALARY"), False, 9))
         Assert.Equal(nil.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0005") & "|", nil.ErrorStr)
     End Sub
 
@@ -295,11 +295,11 @@ Public Class ReturnsJobTests
 
     ' A cheque-book and a statement request of one account wait in the queue; the first is delivered.
     Private Shared Sub RequestScenario()
-        Dim cust As Integer = NewCustomer(1, "NITA SEN", customerType:=1)
+        Dim cust As Integer = NewCustomer(1001, "NITA SEN", customerType:=1)
         Dim ac As bAccounts = AccountJobTests.OpenSb(cust, "NITA SEN", 0)
         Dim codes As New List(Of Integer)
         For Each request As Short In {1S, 2S}
-            Dim q As New bRequestQueue With {.BranchCode = 1, .CustID = cust, .Acno = ac.AcNo, .ChannelID = 1, .RequestID = request,
+            Dim q As New bRequestQueue With {.BranchCode = 1001, .CustID = cust, .Acno = ac.AcNo, .ChannelID = 1, .RequestID = request,
                 .RequestDesc = "CHEQUE BOOK OF 25 LEAVES      025", .ReqRecDate = WorkingDate}
             Assert.True(q.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             codes.Add(q.Code)
@@ -335,13 +335,13 @@ Public Class ReturnsJobTests
         OpenHead(AlmHead, "J34 CALL MONEY LENT")
         OpenHead(AlmFunding, "J34 ALM FUNDING")
         SetPassingLimit(9, 100000D)
-        Dim dr As bDailyTransactions = Voucher(1, AlmHead, EnumClass.TransactionNatureEnum.TransferDebit, 90000D, "J35 SALARY")
+        Dim dr As bDailyTransactions = Voucher(1001, AlmHead, EnumClass.TransactionNatureEnum.TransferDebit, 90000D, "J35 SALARY")
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
-        Dim cr As bDailyTransactions = Voucher(1, AlmFunding, EnumClass.TransactionNatureEnum.Credit, 90000D, "J35 SALARY")
+        Dim cr As bDailyTransactions = Voucher(1001, AlmFunding, EnumClass.TransactionNatureEnum.Credit, 90000D, "J35 SALARY")
         cr.ScrollID = dr.ScrollID : cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1), autho.ErrorStr)
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
         Assert.True(New Solroza.Banking.CBS.CBSData.dBalances().BalTransferFromAccounts(WorkingDate))
         Dim head As New bGLPL
         Assert.True(head.GetRecord(AlmHead))

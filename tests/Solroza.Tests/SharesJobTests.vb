@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J32 share capital, run as the client runs it on the SQL Server stand-in with the database folder's
-' starting data (branch 1 working on 14-Dec-2026, loan type 50): member control parameters, a
+' starting data (branch 1001 working on 14-Dec-2026, loan type 50): member control parameters, a
 ' shortfall pattern of two slabs, a borrower's loan with a passed limit of 200000 holding shares of two
 ' scripts, and the share-capital shortfall the credit line reads against each slab.
 Public Class SharesJobTests
@@ -32,8 +32,8 @@ Public Class SharesJobTests
         Slab(100000.01D, 10000000D, 0D, 0D, 15000D)
         Assert.Equal(2, New bShareCapitalShortFall().GetListByPatternNo(Pattern).Rows.Count)
 
-        Dim loan As Double = OpenAccount("SUNIL PATIL", 50, 1)
-        Dim lim As New bLimitAccount With {.Acno = loan, .BranchCode = 1, .LimitNumber = 1, .Amount = 200000D,
+        Dim loan As Double = OpenAccount("SUNIL PATIL", 50, 1001)
+        Dim lim As New bLimitAccount With {.Acno = loan, .BranchCode = 1001, .LimitNumber = 1, .Amount = 200000D,
             .SanctionDate = WorkingDate, .EffectiveDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
             .Operator_Renamed = 1, .Authorised = 0}
         Assert.True(lim.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -50,7 +50,7 @@ Public Class SharesJobTests
             Dim found As Boolean
             Assert.True(sh.IsValidShareMain(found), sh.ErrorStr)
             Assert.False(found)
-            sh.BranchCode = 1 : sh.TotalShares = CInt(s(1)) : sh.Operator_Renamed = 1 : sh.EntryNode = 3
+            sh.BranchCode = 1001 : sh.TotalShares = CInt(s(1)) : sh.Operator_Renamed = 1 : sh.EntryNode = 3
             Assert.True(sh.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim back As New bCustoemerSharesDetails
             Assert.True(back.GetRecord(loan, 1, CStr(s(0))))
@@ -71,18 +71,17 @@ Public Class SharesJobTests
     Private Shared Sub Slab(ByVal from As Decimal, ByVal upto As Decimal, ByVal minimum As Decimal, ByVal pct As Decimal, ByVal direct As Decimal)
         If New bShareCapitalShortFall().GetRecord(Pattern, from, upto) Then Return
         Dim s As New bShareCapitalShortFall With {.PatternNo = Pattern, .LIMITFROM = from, .LIMITTO = upto, .Minimum = minimum,
-            .Percentage = pct, .DIRECT = direct, .CorrectedOpr = 1, .CorrectedNode = 3, .CorrectedBranchCode = 1}
+            .Percentage = pct, .DIRECT = direct, .CorrectedOpr = 1, .CorrectedNode = 3, .CorrectedBranchCode = 1001}
         Assert.True(s.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' An authorised customer with a passed account of the type at the branch (branch 1's numbers are
-    ' read as another branch's by gBranchCode, so the account allows access from other branches).
+    ' An authorised customer with a passed account of the type at the branch, open to access from other branches.
     Friend Shared Function OpenAccount(ByVal name As String, ByVal acType As Integer, ByVal br As Integer) As Double
         Dim no As Integer = NewCustomer(br, name)
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
         Dim last As Long = ac.GetLastAccountNo(br, acType)
-        ac.AcNo = If(last <> 0, last + 1, If(br = 1, 1000000001L, br * 1000000000L + 1L) + acType * 1000000L)
+        ac.AcNo = If(last <> 0, last + 1, br * 1000000000L + 1L + acType * 1000000L)
         ac.BranchCode = br : ac.AcType = acType : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(acType, "INR")
         ac.CustomerNumber = no : ac.Name = name
         ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
@@ -106,11 +105,11 @@ Public Class SharesJobTests
     Friend Shared Function Officer() As Integer
         Dim user As New bUsers
         If Not user.GetRecordbyAlphacode("j3govt") Then
-            user = New bUsers With {.AlphaCode = "j3govt", .Name = "J30 OFFICER", .BranchCode = 1, .LogInBranch = 1,
+            user = New bUsers With {.AlphaCode = "j3govt", .Name = "J30 OFFICER", .BranchCode = 1001, .LogInBranch = 1001,
                 .PassingLevel = 9, .ChangeFrequency = 30, .CreatedBy = 1}
             Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), user.ErrorStr)
             user.AuthorisedBy = 1
-            Assert.True(user.Pass(1))
+            Assert.True(user.Pass(1001))
             Assert.True(user.GetRecordbyAlphacode("j3govt"))
         End If
         Return user.Code

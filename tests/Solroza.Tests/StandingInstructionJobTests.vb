@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums
 Imports SI = Solroza.Banking.CBS.CBSProc.bStandingInstruction
 
 ' J15 standing instructions and sweeps, run as the client runs them on the SQL Server stand-in with the
-' database folder's starting data (branch 1 working on 14-Dec-2026, RD account type 25), at the deposit
+' database folder's starting data (branch 1001 working on 14-Dec-2026, RD account type 25), at the deposit
 ' branch of four digits (DailyDepositJobTests.OpenBranch): two monthly instructions SB -> RD of 100 entered,
 ' passed by the checker and executed for their due date (bStandingInstruction.siExecute): from an SB account
 ' with 1000 the 100 is posted, from one without funds an alert is logged; both move on a month; a sweep

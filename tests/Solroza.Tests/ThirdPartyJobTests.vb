@@ -3,7 +3,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J31 third-party products, run as the client runs it on the SQL Server stand-in with the database
-' folder's starting data (working date 14-Dec-2026), at a branch of four digits (a copy of branch 1):
+' folder's starting data (working date 14-Dec-2026), at a branch of four digits (a copy of branch 1001):
 ' an insurer's scheme and two premiums due, each debited from the holder's SB account and marked
 ' received; a mutual-fund purchase passed; the day's gold rate, 50 g bought and 10 g sold; a
 ' commemorative coin with its stock and sale heads.

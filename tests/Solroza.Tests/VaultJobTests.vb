@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
 ' J09 vaults, run as the client runs it on the SQL Server stand-in: an in-circulation and a storage
-' vault type and vault for branch 1, passed by a second user (not by their maker), opening balances
+' vault type and vault for branch 1001, passed by a second user (not by their maker), opening balances
 ' with notes, 20000 moved from the storage vault to the main vault and 5000 paid from the main vault
 ' to cashier 1, with the bank's teller GL entries on: each leg writes a voucher on its vault's GL head,
 ' authorised as it is entered (bank nature 25). Vault balances and the voucher read back.
@@ -35,7 +35,7 @@ Public Class VaultJobTests
                 Assert.Equal("en-US", vtBack.LangId)
 
                 Dim vault As New bVaultMaster With {.VaultType = vt.VaultType, .VaultBaseType = baseType, .CurrencyCode = "INR",
-                    .BranchCode = 1, .GLAcNo = If(baseType = 1, MainHead, StoreHead), .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 1,
+                    .BranchCode = 1001, .GLAcNo = If(baseType = 1, MainHead, StoreHead), .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 1,
                     .Authorised = 1, .Operationmode = EnumClass.OperationModeNumbers.OperationMode_Create, .OperationOpr = 1,
                     .OperationEntryDate = #12/14/2026#}
                 Assert.True(vault.IsValid())
@@ -61,12 +61,12 @@ Public Class VaultJobTests
             Dim pay As bVaultTransactions = Transfer(codes(0), MainHead, 5000D, 5)
             Assert.True(pay.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim trn As New bVaultTransactions
-            Assert.True(trn.GetRecord(pay.AutoNo, #12/14/2026#, 1))
+            Assert.True(trn.GetRecord(pay.AutoNo, #12/14/2026#, 1001))
             Assert.Equal(5000D, trn.Amount)
             Assert.Equal(codes(0), trn.VaultCode)
             Assert.NotEqual(0, trn.ScrollId)
             Dim voucher As New bDailyTransactions
-            Assert.True(voucher.GetRecord(1, #12/14/2026#, trn.DailyAuto))
+            Assert.True(voucher.GetRecord(1001, #12/14/2026#, trn.DailyAuto))
             Assert.Equal(1S, voucher.Authorised)
             Assert.Equal(5000D, voucher.Amount)
             Assert.Equal(MainHead, voucher.AcNo)
@@ -92,9 +92,9 @@ Public Class VaultJobTests
     ' Cash out of a vault to cashier 1 in 1000 notes, with its GL leg as the client fills it.
     Private Shared Function Transfer(ByVal vault As Integer, ByVal head As Double, ByVal amount As Decimal, ByVal notes As Integer) As bVaultTransactions
         Dim t As New bVaultTransactions With {.OptionId = EnumClass.VaultTrnOptionID.Debit, .VaultCode = vault, .AcNo = CLng(head),
-            .BranchCode = 1, .CurrencyCode = "INR", .Amount = amount, .C1000 = notes, .EntryNode = 1, .UserID = 1, .TrnDate = #12/14/2026#}
+            .BranchCode = 1001, .CurrencyCode = "INR", .Amount = amount, .C1000 = notes, .EntryNode = 1, .UserID = 1, .TrnDate = #12/14/2026#}
         With t.MyDailyTrn
-            .AcNo = head : .BranchCode = 1 : .Amount = amount : .TrnDate = #12/14/2026# : .CurrencyCode = "INR"
+            .AcNo = head : .BranchCode = 1001 : .Amount = amount : .TrnDate = #12/14/2026# : .CurrencyCode = "INR"
             .CurrencyRate = 1 : .CurrencyAmount = amount : .Particulars = "J09 VAULT CASH" : .OperatorID = 1 : .EntryNode = 1
             .TrnType = EnumClass.TransactionTypeEnum.GL : .VoucherType = EnumClass.VoucherTypesEnum.HCVault
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.HeadCasher
