@@ -2,8 +2,8 @@ Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
-' A branch of four digits for the J21-J24 tests (the code reads an account's branch from the top of a
-' 13-digit number, gBranchCode), its SB accounts and transfers there, as the client enters them.
+' A branch of four digits of its own for the J22/J23 tests, its SB accounts and transfers there, as the
+' client enters them.
 Friend Module BranchSetup
 
     Public ReadOnly WorkingDate As Date = #12/14/2026#
@@ -29,7 +29,7 @@ Friend Module BranchSetup
     End Function
 
     ' An account of the type at the branch for the customer (a new one unless given), passed by the supervisor
-    ' (none: left unpassed); otherBranch lets other branches post to it (gBranchCode reads 13-digit numbers).
+    ' (none: left unpassed); otherBranch lets other branches post to it.
     Public Function OpenAccountAt(ByVal br As Integer, ByVal name As String, Optional ByVal acType As Short = 10, Optional ByVal custNo As Integer = 0,
                                   Optional ByVal supervisor As Integer = 2, Optional ByVal otherBranch As Boolean = False, Optional ByVal processOver As Boolean = True) As Double
         If custNo = 0 Then custNo = NewCustomer(br, name)

@@ -61,8 +61,7 @@ Public Class BrivoToTests
     Private Const FileID As Integer = 2801
     Private Const InHead As Double = 9999001002801
     Private Const PoolHead As Double = 9999001002802
-    ' The code reads an account's branch and type from a 13-digit number (gBranchCode, gBaseType): the
-    ' file is posted at a four-digit branch of its own (its cash-scroll legs stay out of other tests' transfer batches).
+    ' The file is posted at a branch of its own (its cash-scroll legs stay out of other tests' transfer batches).
     Private Const Br As Integer = 1028
     ' Kept in the client's application domain between its two scenarios.
     Private Shared sUtr As String

@@ -16,6 +16,7 @@ Public Class ChequeJobTests
     End Sub
 
     Private Shared Sub StockScenario()
+        Dim supervisor As Integer = Checker()
         ' Each run takes two new books after those of earlier runs.
         Dim start As Integer = New dChequeBookStockTrnHO().GetRecord(0, "select * from chequebookstocktrnho where series='" & Series & "'").Rows.Count * 25 + 1
         For i As Integer = 0 To 1
@@ -44,7 +45,7 @@ Public Class ChequeJobTests
         Dim inward As New bBranchInwardChqTrn
         Assert.Equal(queue, QueueAuto(inward.GetListToMarkReceived(1001), start))
         Assert.True(inward.MarkAsReceived(queue, 1))
-        Assert.True(inward.PassRejectForMarkReceived(queue, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.True(inward.PassRejectForMarkReceived(queue, supervisor, EnumClass.TransactionPassRejectEnum.Pass))
         Assert.True(summary.GetRecord(1001))
         Assert.Equal(held + 2, summary.Pages25)
         Dim stock As DataTable = New bChequeBookStockTrnBr().GetAvailableSeriesForIssue(1001, 25, 0, "INR")
@@ -53,13 +54,13 @@ Public Class ChequeJobTests
         ' The first book goes to a new SB account, marked by the maker and passed by a checker.
         ChequeBooksForSb()
         Dim custNo As Integer = NewCustomer(1001, "MEERA NAIR")
-        Dim acno As Double = OpenAccountAt(1001, "MEERA NAIR", 10, custNo)
+        Dim acno As Double = OpenAccountAt(1001, "MEERA NAIR", 10, custNo, supervisor)
         Dim issue As New bChequeBookStockTrnBr With {.BranchCode = 1001, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
             .StartPage = start, .lngNoOfBooks = 1, .CurrencyCode = "INR", .lngUserID = 1, .DispatchThru = "BY HAND"}
         Assert.True(issue.MarkChequeBookForCustomer(False), issue.ErrorStr)
         Dim request() As DataRow = issue.GetListForCustomerDespatchAutho(1001, 0).Select("acno=" & acno)
         Assert.Single(request)
-        Assert.True(issue.PassRejectForCustomerDespatch(CInt(request(0)("auto")), 2, False, EnumClass.TransactionPassRejectEnum.Pass), issue.ErrorStr)
+        Assert.True(issue.PassRejectForCustomerDespatch(CInt(request(0)("auto")), supervisor, False, EnumClass.TransactionPassRejectEnum.Pass), issue.ErrorStr)
 
         Dim book As New bChequeBook
         Assert.True(book.GetRecordForTransaction(1001, acno, start + 24, Series))

@@ -7,11 +7,11 @@ Imports Solroza.Banking.CBS.Enums
 ' the head (a transfer to itself refused), each closing passed by the checker: status closed and
 ' balance 0. An SB account marked inactive to 31-Dec (an end before the working date refused), the
 ' marking passed, then marked for reversal and the reversal passed: the account is regular again.
-' An SB account of branch 1025 moved to the second savings type (11, 25_closure.sql) under the same serial.
+' An SB account of branch 1001 moved to the second savings type (11, 25_closure.sql) under the same serial.
 Public Class ClosureJobTests
 
     Private Const Head As Double = 9999001002501
-    Private Const Br As Integer = 1025
+    Private Const Br As Integer = 1001
     Private Const FundHead As Double = 9999001002502
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
 
@@ -85,7 +85,7 @@ Public Class ClosureJobTests
 
     ' The type transfer as the code's own unclaimed-account transfer does it (bFriTrans.TransferUnclaimedAc):
     ' the record entered passed, the old account closed, then its balance moved to the new number (branch,
-    ' type, serial: the type is read from the 13-digit number, hence branch 1025).
+    ' type, serial: the type is read from the 13-digit number).
     <Fact>
     Public Sub AnSbAccountIsTransferredToAnotherType()
         Client.Run(AddressOf TypeTransferScenario)
@@ -93,7 +93,8 @@ Public Class ClosureJobTests
 
     Private Shared Sub TypeTransferScenario()
         CreatePostingProcedures()
-        FourDigitBranch(Br, "J25 BRANCH")
+        SetPassingLimit(9, 1000000D, Br) : FirstEntryByTransfer()
+        Checker() ' user 2, the supervisor the account helpers take
         OpenHead(FundHead, "J25 FUNDING", Br)
         Dim old As Double = OpenAccountAt(Br, "RAVI MENON")
         TransferAt(Br, FundHead, old, 1000D, "J25 OPENING")

@@ -4,8 +4,7 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J17 daily deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1001 working on 14-Dec-2026, daily deposit type 30), at a branch of four digits
-' entered as a copy of branch 1001 (the code reads an account's branch from the top of a 13-digit number,
-' gBranchCode, so branch 1001's 10-digit accounts would read as another branch's): the daily deposit
+' entered as a copy of branch 1001: the daily deposit
 ' scheme's control entered and passed; an agent with its SB collection account, passed; two daily deposit
 ' accounts mapped to it; the day's collection entered from the agent's list and passed by the checker;
 ' the agent's totals read back and the day's vouchers generated. The PPF parameters and the master a PPF

@@ -12,7 +12,7 @@ Public Class ElectronicPaymentJobTests
     Private Const OtherBankHead As Double = 9999001001401
     Private Const OutHead As Double = 9999001001402
     Private Const FundHead As Double = 9999001001403
-    ' A four-digit branch of its own (gBranchCode reads a branch from 13-digit account numbers).
+    ' A branch of its own (its transfers' cash-scroll legs: FundedSb).
     Private Const Br As Integer = 1014
 
     <Fact>

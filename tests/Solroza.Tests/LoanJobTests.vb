@@ -10,9 +10,7 @@ Imports Solroza.Banking.CBS.Enums
 ' second call pays nothing; the first EMI repaid from SB,
 ' marked on the schedule with its interest/principal split and the principal due read back; a
 ' pre-closure of the rest entered.
-' The accounts are kept at branch 1019, a copy of branch 1001: the code reads an account's branch from the
-' top of a 13-digit number (gBranchCode), and branch 1001's shorter numbers make every voucher look
-' inter-branch.
+' The accounts are kept at branch 1019, a copy of branch 1001 on line.
 Public Class LoanJobTests
 
     Friend Shared ReadOnly WorkingDate As Date = #12/14/2026#

@@ -81,10 +81,10 @@ Public Class LockerJobTests
         Assert.Equal(2, CInt(kept.ContentQty))
     End Sub
 
-    ' A year's rent of 1200 on a locker allotted at branch 1023 (13-digit numbers, so the charge lookup
-    ' reads the branch and type from the number), taken from the holder's SB account: the charges test's
-    ' pattern 23/1 is set for locker operation charges (9041) on locker accounts of the branch's grade
-    ' with a rent income head; the entry posts the income credit and the SB debit when passed.
+    ' A year's rent of 1200 on a locker allotted at the charges test's branch 1023, taken from the holder's
+    ' SB account: the charges test's pattern 23/1 is set for locker operation charges (9041) on locker
+    ' accounts of the branch's grade with a rent income head; the entry posts the income credit and the SB
+    ' debit when passed.
     <Fact>
     Public Sub LockerRentIsCollectedFromTheHoldersAccount()
         Client.Run(AddressOf RentScenario)

@@ -13,8 +13,7 @@ Public Class RemittanceJobTests
     Private Const FundHead As Double = 9999001001302
     Private Const POHead As Double = 9999001001303
     Private Const Series As String = "J13"
-    ' The code reads an account's branch from the top of a 13-digit number (gBranchCode), so the drafts
-    ' are issued at a branch of four digits, entered once as a copy of branch 1001.
+    ' The drafts are issued at a branch of four digits, entered once as a copy of branch 1001.
     Private Const Br As Integer = 1013
 
     <Fact>

@@ -10,7 +10,7 @@ Imports Solroza.Banking.CBS.Enums
 ' second only.
 Public Class TdsJobTests
 
-    Private Const Br As Integer = 1024
+    Private Const Br As Integer = 1001
     Private Const DepositType As Short = 24
     Private Const TaxCode As Short = 24
 
@@ -20,7 +20,8 @@ Public Class TdsJobTests
     End Sub
 
     Private Shared Sub TdsScenario()
-        FourDigitBranch(Br, "J24 BRANCH")
+        SetPassingLimit(9, 1000000D, Br) : FirstEntryByTransfer()
+        Checker() ' user 2, the supervisor the account helpers take
         RatePatterns()
         Dim fd As Double = OpenAccountAt(Br, "J24 DEPOSITOR ONE", DepositType, NewCustomer(Br, "J24 DEPOSITOR ONE", itCode:=TaxCode))
         Dim small As Double = OpenAccountAt(Br, "J24 DEPOSITOR TWO", DepositType, NewCustomer(Br, "J24 DEPOSITOR TWO", itCode:=TaxCode))
