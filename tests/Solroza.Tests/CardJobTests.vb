@@ -39,7 +39,7 @@ Public Class CardJobTests
             req.Authorised = 1 : req.Supervisor = checker : req.AuthoNode = 3 : req.AuthorisedTime = WorkingDate
             Assert.True(req.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
             ' The authorised new-card request goes into the file for the card bureau.
-            Dim file As DataTable = New bCustomerCardRequest().GetListForFileGenerate(1, WorkingDate, WorkingDate, cust, cust, req.Auto_Renamed, req.Auto_Renamed, 0)
+            Dim file As DataTable = New bCustomerCardRequest().GetListForFileGenerate(1001, WorkingDate, WorkingDate, cust, cust, req.Auto_Renamed, req.Auto_Renamed, 0)
             Assert.Equal(1, file.Rows.Count)
             Assert.Equal(CDbl(acno), CDbl(file.Rows(0)("AcNo")))
 

@@ -18,14 +18,14 @@ Public Class ReturnsJobTests
         Assert.True(main.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal("EXPENDITURE", New bBUDGETMAINGROUPMASTER().GetList(0).Select("Code = " & mainCode).Single()("MainGroupNAME"))
 
-        ' A GL head's yearly budget at branch 1, entered once and amended after.
+        ' A GL head's yearly budget at branch 1001, entered once and amended after.
         Dim budget As New bBudget
-        Dim known As Boolean = budget.GetRecord(30000000001, 1, 2027)
-        budget.AcNo = 30000000001 : budget.BranchCode = 1 : budget.FinancialYear = 2027 : budget.Freq = 12
+        Dim known As Boolean = budget.GetRecord(30000000001, 1001, 2027)
+        budget.AcNo = 30000000001 : budget.BranchCode = 1001 : budget.FinancialYear = 2027 : budget.Freq = 12
         budget.Balance = 600000D : budget.Particulars = "RENT" : budget.EntryOpr = 1 : budget.EntryTime = #12/14/2026#
         Assert.True(budget.InsertUpdateRecord(If(known, EnumClass.DataUpdateEnum.Update, EnumClass.DataUpdateEnum.Insert)))
         Dim budgetBack As New bBudget
-        Assert.True(budgetBack.GetRecord(30000000001, 1, 2027))
+        Assert.True(budgetBack.GetRecord(30000000001, 1001, 2027))
         Assert.Equal(600000D, budgetBack.Balance)
 
         ' A group numbered as the client shows it (GetNextAutoNo), the server numbering the row.
@@ -68,7 +68,7 @@ Public Class ReturnsJobTests
         Dim split As New bBudgetAppropriation With {.BudgetDetailId = back.BudgetDetailId, .FirstHalf = 200000,
                                                     .SecondHalf = 280000, .Opr = 1, .EntryDate = #12/14/2026#}
         Assert.True(split.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Dim view As DataTable = New bBudgetPraposal().GetBudgetViewDate(2027, #4/1/2026#, 1, groupId, "H")
+        Dim view As DataTable = New bBudgetPraposal().GetBudgetViewDate(2027, #4/1/2026#, 1001, groupId, "H")
         Dim viewRow As DataRow = view.Select("budgetid = " & heads(1)).Single()
         Assert.Equal(200000D, CDec(viewRow("FirstHalf")))
         Assert.Equal(280000D, CDec(viewRow("SecondHalf")))
@@ -190,7 +190,8 @@ Public Class ReturnsJobTests
     End Sub
 
     Private Shared Sub StatementScenario()
-        Dim acno As Double = OpenAccountAt(1001, "LATA IYER", 10, NewCustomer(1001, "LATA IYER", "MS"), Checker(), processOver:=False)
+        Dim cust As Integer = NewCustomer(1001, "LATA IYER", "MS")
+        Dim acno As Double = OpenAccountAt(1001, "LATA IYER", 10, cust, Checker(), processOver:=False)
         Dim book As New bPassBook With {.BranchCode = 1001, .Acno = acno, .DepositNumber = 0, .PassBookType = "SB",
             .PassBookIssued = 1, .TotalPassBookIssued = 1, .PassBookFormat = 1, .PassBookPages = 20, .CurrentPage = 1}
         Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
@@ -203,6 +204,21 @@ Public Class ReturnsJobTests
         Assert.True(bookBack.GetRecord(acno, 0))
         Assert.Equal(3S, bookBack.LinesPrinted)
         Assert.Equal(20S, bookBack.PassBookPages)
+
+        ' The branch prints passbooks for SB: a transfer to her SB account (process over), once passed, is
+        ' a line of its passbook, waiting to be printed.
+        Dim sbBr As New bAccountTypeBr
+        Dim exists As Boolean = sbBr.GetRecord(10, 1001, "INR")
+        sbBr.Code = 10 : sbBr.BranchCode = 1001 : sbBr.CurrencyCode = "INR" : sbBr.PassbookPrintingAllow = 1
+        sbBr.AddEdit = If(exists, EnumClass.AcAddEditEnum.Modify, EnumClass.AcAddEditEnum.Add) : sbBr.LastCorrectionOpr = 1 : sbBr.CorrectedNode = 3
+        Assert.True(sbBr.InsertUpdateRecord(If(exists, EnumClass.DataUpdateEnum.Update, EnumClass.DataUpdateEnum.Insert)))
+        SetPassingLimit(9, 100000D, 1001)
+        FirstEntryByTransfer()
+        OpenHead(DrHead, "J35 SALARIES PAYABLE")
+        Dim sb As Double = OpenAccountAt(1001, "LATA IYER", 10, cust, Checker())
+        TransferAt(1001, DrHead, sb, 450D, "J35 PASSBOOK")
+        Dim lines = New bPassBook().GetRecordsForPassbook(sb, WorkingDate, True).Rows.Cast(Of DataRow).ToList()
+        Assert.Equal({"3|450.00|J35 PASSBOOK"}, lines.Select(Function(r) CInt(r("CrDr")) & "|" & CDec(r("Amount")).ToString("0.00") & "|" & CStr(r("Particulars")).Trim()).ToArray())
 
         ' Three credits to a GL head in one transfer scroll, passed (as J07 posts them); the day's
         ' statement of the head runs its balance on by each credit.
