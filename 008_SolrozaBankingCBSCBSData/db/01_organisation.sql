@@ -545,3 +545,34 @@ CREATE TABLE OptionList (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Statistics code tables of the range (bStatistics/dStatistics enter them; the customer, account
+-- code and credit-line screens pick from them): a code and its description per language.
+CREATE TABLE Industry (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Health (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Location (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE LimitNature (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO

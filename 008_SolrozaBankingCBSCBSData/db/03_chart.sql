@@ -1218,3 +1218,15 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (12, 3, 'OpeningBalance', 0, 'OpeningBalance', 'Balances', 1),
   (12, 4, 'ClosingBalance', 0, 'ClosingBalance', 'Balances', 1)
 GO
+
+-- GL heads mapped to the balance-sheet final groups (dGLHeadFinalMapping; the balance-sheet
+-- reports of clsReport3/clsReport5 read it by GLAcNo).
+CREATE TABLE GLHeadFinalMapping (
+  GLAcNo numeric(18,0) NOT NULL,
+  FinalGroupCode int,
+  SubGroupCode int,
+  GroupId int,
+  Status smallint,
+  PRIMARY KEY (GLAcNo)
+)
+GO

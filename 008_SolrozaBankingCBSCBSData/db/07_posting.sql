@@ -400,3 +400,12 @@ CREATE TABLE OffLineLimits (
   Authorised smallint
 )
 GO
+
+-- Accounts whose balances are applied as a group (bGroupBalanceAccounts / dGroupBalanceAccounts).
+CREATE TABLE GroupBalanceAccounts (
+  Acno numeric(18,0) NOT NULL,
+  BranchCode int,
+  ApplyBy varchar(20),
+  PRIMARY KEY (Acno)
+)
+GO

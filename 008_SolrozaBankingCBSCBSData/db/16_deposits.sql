@@ -110,3 +110,82 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, S
   MinimumAmount, MaximumAmount, MultipleOfAmount) VALUES
   (25, 'INR', 6, 'RECURRING DEPOSIT', 'RD', 'R', 'M', 6, 120, 100, 10000000, 10)
 GO
+
+-- Flexi (FLDSIQ) deposit rate patterns per type and period (bFLDSIQPattern through dFLDSIQRatePattern).
+CREATE TABLE FLDSIQRatePattern (
+  FLDSIQType smallint NOT NULL,
+  FLDSIQBaseType smallint,
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  FLDSIQRate decimal(9,4),
+  Operator int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (FLDSIQType, StartingDate)
+)
+GO
+-- Deposit rate patterns (a statistics code table: dStatistics, the deposit screens pick a pattern
+-- by Applicable, SeniorCitizen and Staff).
+CREATE TABLE FDRatePattern (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  Applicable smallint,
+  SeniorCitizen smallint,
+  Staff smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Deposit receipt series sent to a branch and received there (bFDBranchStock / dFDBranchStock).
+CREATE TABLE FDBranchStock (
+  Auto int NOT NULL,
+  FDAuto int,
+  BranchCode int,
+  SchemeCode int,
+  SchemeAlpha varchar(20),
+  Series varchar(20),
+  StartingNo int,
+  EndingNo int,
+  LastReceiptNumber bigint,
+  SeriesOver smallint,
+  DispatchEntryDate datetime,
+  DispatchAuthoDate datetime,
+  DispatchOpr int,
+  DispatchSpr int,
+  DispatchAuthorised smallint,
+  ReceivedEntryDate datetime,
+  ReceivedAuthoDate datetime,
+  ReceivedOpr int,
+  ReceivedSpr int,
+  ReceivedAuthorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Deposit receipts to be printed again (bFDReprint / dFDReprint).
+CREATE TABLE FDReprint (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  DepositNo smallint,
+  OldReceiptAlpha varchar(20),
+  OldReceiptNo varchar(20),
+  NewReceiptAlpha varchar(20),
+  NewReceiptNo varchar(20),
+  PrintDate datetime,
+  ReprintCode smallint,
+  Remark varchar(200),
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  Status smallint,
+  ReprintFromModule smallint,
+  PrintFromNode int,
+  DupReceiptChgPattern int,
+  DupReceiptCharges money,
+  DupReceiptChgMode smallint,
+  DupReceiptChgAcNo numeric(18,0),
+  CashierAuto int,
+  TransactionCode int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -28,3 +28,60 @@ CREATE TABLE RateMaster (
   PRIMARY KEY (Acno, EffectiveDate)
 )
 GO
+
+-- Day-by-day interest worked out for an account (dIntCalc copies the calculation's rows here;
+-- the interest advices and certificates read them back).
+CREATE TABLE InterestCalcHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  UserInputStDate datetime,
+  UserInputEndDate datetime,
+  IntFromDate datetime,
+  IntToDate datetime,
+  CrPattern smallint,
+  ProductDate datetime,
+  MonthID smallint,
+  DrawingPower money,
+  CrProduct money,
+  CrRate decimal(9,4),
+  CrInterestAmt money,
+  DrProduct money,
+  DrRate decimal(9,4),
+  DrInterestAmt money,
+  AgClgProduct money,
+  AgClgRate decimal(9,4),
+  AgClgInterestAmt money,
+  PnlProduct money,
+  PnlRate decimal(9,4),
+  PnlInterestAmt money,
+  IntCalcDate datetime,
+  IntApplyDate datetime,
+  ReportDesc varchar(100),
+  InterestIndCr smallint,
+  InterestIndDr smallint,
+  InterestIndPenal smallint,
+  DrProdDays int,
+  AgClgProdDays int,
+  PenalProdDays int,
+  DrBalance money,
+  TaxOnCrInt money,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- An account's interest rate locked and unlocked (bLockUnLockInterestRate / dLockUnLockInterestRate).
+CREATE TABLE LockUnLockInterestRate (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  LockDate datetime,
+  LockOperator int,
+  LockSupervisor int,
+  UnLockDate datetime,
+  UnLockOperator int,
+  UnLockSupervisor int,
+  Remarks varchar(200),
+  Authorised int,
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -464,3 +464,27 @@ CREATE TABLE IBTrnLmtMaster (
   PRIMARY KEY (UserId, AcNo)
 )
 GO
+
+-- Internet-banking activations entered for a customer, waiting to be passed (dUsers).
+CREATE TABLE IBUserActivationEntry (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Custno int,
+  FinalString varchar(500),
+  PrefUserid varchar(50),
+  Operator int,
+  CustEmailId varchar(100),
+  TransEmailId varchar(100),
+  EmailPwdReq smallint,
+  MobileNumber varchar(20),
+  CellProviderId smallint,
+  SMSPwdReq smallint,
+  BranchCode int,
+  EBankingAllowed smallint,
+  ThumbImpressionReq smallint,
+  SecurityQuestionReq smallint,
+  ImageCaptchaReq smallint,
+  AddressType varchar(20),
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO

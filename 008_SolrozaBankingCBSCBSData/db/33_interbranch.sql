@@ -88,3 +88,68 @@ CREATE TABLE IBITTransactions (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- Inter-branch transfer advices raised by one branch and responded to by the other (bibit / dIBIT).
+CREATE TABLE IBIT (
+  BranchCode int NOT NULL,
+  IBITCode int NOT NULL,
+  Year smallint NOT NULL,
+  IBITNo int NOT NULL,
+  IBITDate datetime,
+  TrnDate datetime,
+  TrnType smallint,
+  DailyAuto int,
+  ScrollNumber int,
+  Acno numeric(18,0),
+  CrDr smallint,
+  Amount money,
+  CurrencyCode varchar(5),
+  CurrencyRate decimal(18,6),
+  CurrencyAmount money,
+  Favouring varchar(100),
+  RefBank smallint,
+  RefBranch int,
+  Ind smallint,
+  SchType varchar(20),
+  SchNumber int,
+  SubTransferCode varchar(20),
+  IssueOperator int,
+  IssueSupervisor int,
+  IssueRemark1 varchar(100),
+  IssueRemark2 varchar(100),
+  IssueRemark3 varchar(100),
+  IssueRemark4 varchar(100),
+  IssueRemark5 varchar(100),
+  RespondAuto int,
+  RespondDate datetime,
+  RespondOperator int,
+  RespondSupervisor int,
+  RespondRemark1 varchar(100),
+  RespondRemark2 varchar(100),
+  RespondRemark3 varchar(100),
+  RespondRemark4 varchar(100),
+  RespondRemark5 varchar(100),
+  DuplicateIBITNumber int,
+  DuplicateIBITDate datetime,
+  IsAuthoInRefBranch int,
+  IsEntrySplit smallint,
+  SplitIBITNumber varchar(50),
+  Authorised smallint,
+  Status smallint,
+  StatusDate datetime,
+  PRIMARY KEY (BranchCode, IBITCode, Year, IBITNo)
+)
+GO
+-- Inter-branch transfer codes and their GL heads (dIBITDetails).
+CREATE TABLE IBITDetails (
+  Code int NOT NULL,
+  Description varchar(100),
+  Acno numeric(18,0),
+  Type smallint,
+  SubTrCode smallint,
+  Operator int,
+  IsAuthorised smallint,
+  Status smallint,
+  PRIMARY KEY (Code)
+)
+GO

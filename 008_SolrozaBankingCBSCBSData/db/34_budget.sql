@@ -251,3 +251,58 @@ IF OBJECT_ID('FDBalances') IS NULL CREATE TABLE FDBalances (
   PRIMARY KEY (Acno, DepositNumber, TrnDate)
 )
 GO
+
+-- The weekly (Friday) return: its parameters per report and the lines of each report with the GL
+-- ranges summed into them (dFriday; dALM and dGLStatisticRep read the return's dates).
+CREATE TABLE FridayParameters (
+  ReportCode int NOT NULL,
+  PreviousDate datetime,
+  CurrentDate datetime,
+  TypeOfReport smallint,
+  PrintingFormat smallint,
+  StatmentFrequency smallint,
+  DaysForUpdation smallint,
+  AmountRoundOff smallint,
+  CreateAsciiFile smallint,
+  PRIMARY KEY (ReportCode)
+)
+GO
+CREATE TABLE FridayMaster (
+  ReportCode int NOT NULL,
+  RecordType smallint,
+  AcNo int NOT NULL,
+  Description varchar(100),
+  HeadOfficeCode varchar(20),
+  Coloumn smallint,
+  TotalItem smallint,
+  TotalLevel smallint,
+  AccountNature smallint,
+  PreviousAmount money,
+  CurrentAmount money,
+  AmountPercentage decimal(9,4),
+  SGlAcno1 numeric(18,0), EGlAcno1 numeric(18,0),
+  SGlAcno2 numeric(18,0), EGlAcno2 numeric(18,0),
+  SGlAcno3 numeric(18,0), EGlAcno3 numeric(18,0),
+  SGlAcno4 numeric(18,0), EGlAcno4 numeric(18,0),
+  SGlAcno5 numeric(18,0), EGlAcno5 numeric(18,0),
+  SGlAcno6 numeric(18,0), EGlAcno6 numeric(18,0),
+  SGlAcno7 numeric(18,0), EGlAcno7 numeric(18,0),
+  SGlAcno8 numeric(18,0), EGlAcno8 numeric(18,0),
+  SGlAcno9 numeric(18,0), EGlAcno9 numeric(18,0),
+  SGlAcno10 numeric(18,0), EGlAcno10 numeric(18,0),
+  SGlAcno11 numeric(18,0), EGlAcno11 numeric(18,0),
+  SGlAcno12 numeric(18,0), EGlAcno12 numeric(18,0),
+  PreviousAccountTotal smallint,
+  CurrentAccountTotal smallint,
+  Indicator smallint,
+  PRIMARY KEY (ReportCode, AcNo)
+)
+GO
+-- Amounts of a base date spread over date buckets for the ALM statements (dALM, dGLStatisticRep).
+CREATE TABLE FridayDate (
+  BaseDt datetime,
+  FromDt datetime,
+  ToDate datetime,
+  Amount money
+)
+GO

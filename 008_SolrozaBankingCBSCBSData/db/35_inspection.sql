@@ -24,3 +24,43 @@ CREATE TABLE RequestQueue (
   ApplicantPinCode numeric(10,0), ApplicantBirthDate datetime
 )
 GO
+
+-- Inspections allotted to an officer for a branch (bInspectionAllocation / dInspectionAllocation).
+CREATE TABLE InspectionAllocation (
+  InspAuto int IDENTITY(1,1) NOT NULL,
+  InspBranch int,
+  InspOfficer int,
+  AuditType smallint,
+  AuditStartDate datetime,
+  InspStartDate datetime,
+  InsEndDate datetime,
+  SolveDate datetime,
+  Remarks varchar(200),
+  EntryDate datetime,
+  EntryNode int,
+  Opr int,
+  Status smallint,
+  PRIMARY KEY (InspAuto)
+)
+GO
+-- The questions answered in an inspection and the remarks on them (bInspectionTrn / dInspectionTrn).
+CREATE TABLE InspectionTrn (
+  Auto int IDENTITY(1,1) NOT NULL,
+  InspAuto int,
+  InspType smallint,
+  QuesType smallint,
+  QuesCode smallint,
+  Nature smallint,
+  Number1 int,
+  Amount1 money,
+  Remarks1 varchar(200),
+  OfficerRemarks varchar(200),
+  ManagerRemarks varchar(200),
+  MgmtRemarks varchar(200),
+  Opr int,
+  Spr int,
+  Authoriesd smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
