@@ -576,3 +576,13 @@ CREATE TABLE LimitNature (
   PRIMARY KEY (Code, LangId)
 )
 GO
+-- IMF codes that GL heads are reported under (bIMFCode / dIMFCode; Accounts.IMFCode names one).
+CREATE TABLE IMFCodeMaster (
+  ID int NOT NULL,
+  Code varchar(20),
+  Descr varchar(100),
+  BRLF varchar(5),
+  LangId varchar(10),
+  PRIMARY KEY (ID)
+)
+GO

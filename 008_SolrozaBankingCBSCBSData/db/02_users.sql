@@ -208,3 +208,28 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (1, 'EN-US', 'MASTERS', 'MST'),
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
+
+-- Short keys that open a screen or post to a GL head, and the keys each user has
+-- (bHotkey / dHotKey, bHotkeyUser / dHotKeyUser).
+CREATE TABLE HotKey (
+  HotKey varchar(20) NOT NULL,
+  HotKeyID smallint,
+  Code int,
+  Descr varchar(100),
+  ModuleCode int,
+  BranchCode int,
+  GLAcNo numeric(18,0),
+  CurrencyCode varchar(5),
+  VaultType smallint,
+  VaultBaseType smallint,
+  Status smallint,
+  PRIMARY KEY (HotKey)
+)
+GO
+CREATE TABLE HotKeyUser (
+  UserID int NOT NULL,
+  HotKey varchar(20) NOT NULL,
+  ModuleCode int,
+  PRIMARY KEY (UserID, HotKey)
+)
+GO

@@ -1230,3 +1230,112 @@ CREATE TABLE GLHeadFinalMapping (
   PRIMARY KEY (GLAcNo)
 )
 GO
+
+-- GL/PL head groups of the printed statements and the heads mapped to them (bGLPLHeadMaster /
+-- dGLPLHeadMaster, dGLPLHeadMapping, dGLPL).
+CREATE TABLE GLPLHeadMaster (
+  Code int NOT NULL,
+  Descr varchar(100),
+  GLPL smallint,
+  LiabAsset smallint,
+  Schedule varchar(20),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE GLPLHeadMapping (
+  Acno numeric(18,0) NOT NULL,
+  HeadCode int,
+  Status smallint,
+  PRIMARY KEY (Acno)
+)
+GO
+-- A GL head's own passing limits per transaction kind (bGLPLPassingLevels / dGLPLPassingLevels).
+CREATE TABLE GLPLPassingLevels (
+  Acno numeric(18,0) NOT NULL,
+  Code int NOT NULL,
+  CurrencyCode varchar(5) NOT NULL,
+  DebitCash money,
+  DebitTransfer money,
+  DebitClearing money,
+  CreditCash money,
+  CreditTransfer money,
+  CreditClearing money,
+  IBDebitCash money,
+  IBDebitTransfer money,
+  IBDebitClearing money,
+  IBCreditCash money,
+  IBCreditTransfer money,
+  IBCreditClearing money,
+  PRIMARY KEY (Acno, Code, CurrencyCode)
+)
+GO
+
+-- The bank's foreign-exchange policy (one row; bFxPolicyParameter / dFxPolicyParameter).
+CREATE TABLE FxPolicyParameter (
+  Auto int NOT NULL,
+  FxPolicyType smallint,
+  FXRevaluation smallint,
+  AdjustCurrPurSales smallint,
+  GenRealizedGainLossVoucher smallint,
+  GenUnRealizedGainLossVoucher smallint,
+  ProcessUnRealizedGainLoss smallint,
+  GLRevaluationApplicable int,
+  TrfFxPLInBaseCurrency smallint,
+  AdjBoxBalOnDaily smallint,
+  EntryDate datetime,
+  Operator int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Inter-bank borrowing and capital heads (one row; bInterBankBorrowing / dInterBankBorrowing).
+CREATE TABLE InterBankBorrowing (
+  BorrowingGLAcNo numeric(18,0) NOT NULL,
+  Tier1CapitalGLAcNo numeric(18,0),
+  Tier2CapitalGLAcNo numeric(18,0),
+  EntryTime datetime,
+  Node int,
+  Opr int,
+  PRIMARY KEY (BorrowingGLAcNo)
+)
+GO
+-- Exchange rates asked for a foreign-currency deal and approved (bRateApproval / dRateApproval;
+-- FReceiptPayment.RateChangeRefNo names one).
+CREATE TABLE FRateApproval (
+  AutoId int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  AcNo numeric(18,0),
+  PartyName varchar(100),
+  BeneficiaryCode int,
+  RecCurrency varchar(5),
+  PayCurrency varchar(5),
+  Amount money,
+  CurrRate decimal(18,6),
+  CurrBuyingRate decimal(18,6),
+  CurrSellingRate decimal(18,6),
+  SuggestRate decimal(18,6),
+  SuggestedBuyingRate decimal(18,6),
+  SuggestedSellingRate decimal(18,6),
+  ApprovRate decimal(18,6),
+  ApproveBuyingRate decimal(18,6),
+  ApproveSellingRate decimal(18,6),
+  PassportNo varchar(50),
+  PassIssueDate datetime,
+  PassExpDate datetime,
+  IssuePlace varchar(100),
+  NationalId varchar(50),
+  Email varchar(100),
+  Remarks varchar(200),
+  AuthRemarks varchar(200),
+  OprUserId int,
+  OprRunDate datetime,
+  TerminalId int,
+  SupUserId int,
+  SupRunDate datetime,
+  AuthoTerminalId int,
+  AuthoInd int,
+  Status int,
+  PRIMARY KEY (AutoId)
+)
+GO

@@ -888,3 +888,113 @@ CREATE TABLE CustAdditionalInfo (
   TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
 )
 GO
+
+-- A minor's guardian with photo and signature, entered and passed (bGuardianSignatures /
+-- dGuardianSignatures).
+CREATE TABLE GuardianSignatures (
+  Auto int NOT NULL,
+  BranchCode int,
+  CustNo int,
+  FirstCode int,
+  FieldCode smallint,
+  Name varchar(100),
+  RelationMinor int,
+  BirthDate datetime,
+  Address1 varchar(100),
+  Address2 varchar(100),
+  Address3 varchar(100),
+  CellPhone varchar(20),
+  CitizenId varchar(50),
+  CitizenIdIssueDate datetime,
+  CitizenIdExpiryDate datetime,
+  CitizenIdIssuePlace varchar(100),
+  PassportNumber varchar(50),
+  PassportIssueDate datetime,
+  PassportExpiryDate datetime,
+  PassportIssuePlace varchar(100),
+  Photo image,
+  Sign image,
+  OldValue varchar(200),
+  PrevAuto int,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  AuthoNode int,
+  EntryTime datetime,
+  AuthorisedDateTime datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Fingerprints taken for a customer (bFPData / dFPData), the device listener's captures
+-- (ListenerMaster) and the migrated ones mapped to customers and accounts (dFPMigrationMain).
+CREATE TABLE FPData (
+  Auto int NOT NULL,
+  BatchId int,
+  PrevBatchId int,
+  BranchCode int,
+  CustNo int,
+  Acno numeric(18,0),
+  SignatoriesNo varchar(20),
+  Name varchar(100),
+  ShortName varchar(50),
+  FingerID int,
+  DeviceType smallint,
+  EntryType smallint,
+  Template varchar(max),
+  RawData varchar(max),
+  UserID int,
+  Processed smallint,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  AuthoNode int,
+  EntryTime datetime,
+  AuthorisedDateTime datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE ListenerMaster (
+  Auto int NOT NULL,
+  BatchId int,
+  BranchCode int,
+  CustNo int,
+  ShortName varchar(50),
+  FingerID int,
+  DeviceType smallint,
+  Template varchar(max),
+  RawData varchar(max),
+  Processed smallint,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  AuthoNode int,
+  EntryTime datetime,
+  AuthorisedDateTime datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE FPDataMapping (
+  FPDataBatchId int,
+  FPDataAuto int,
+  CustNo int,
+  Acno numeric(18,0),
+  SignatoriesNo varchar(20),
+  EntryTime datetime,
+  Status smallint
+)
+GO
+CREATE TABLE FPCustomerMapping (
+  AutoId int IDENTITY(1,1) NOT NULL,
+  FPDataBatchId int,
+  CustNo int,
+  MainCustNo int,
+  Status smallint,
+  PRIMARY KEY (AutoId)
+)
+GO

@@ -987,3 +987,34 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (3, 139, 'LogNumber', 0, 'LogNumber', 'AccountMaster', 1),
   (3, 140, 'ApplicationNumber', 0, 'ApplicationNumber', 'AccountMaster', 1)
 GO
+
+-- Balances brought over from the bank's former system, checked against the opened accounts
+-- (dLegacyBalance).
+CREATE TABLE LegacyBalance (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  BalanceDate datetime,
+  Balance money,
+  SystemBalance money,
+  LastTrnDate datetime,
+  Name smallint,
+  JointGuardian smallint,
+  Photo smallint,
+  Signature smallint,
+  PhotoSign smallint,
+  Freez smallint,
+  AcClose smallint,
+  Particulars varchar(200),
+  Particulars1 varchar(200),
+  EntryDate datetime,
+  EntryTime datetime,
+  EntryNode int,
+  Opr int,
+  Spr int,
+  AuthoDateTime datetime,
+  AuthoNode int,
+  Authorised int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -150,3 +150,71 @@ CREATE TABLE ProductIntegration (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Loose cheque leaves asked for (queue) and issued (bLooseChequeBook / dLooseChequeBook,
+-- dLooseChequeQueue), and inward cheque stock reported lost (bChequeBookStockTrnBr / dLostInwardChqTrn).
+CREATE TABLE LooseChequeQueue (
+  Auto int NOT NULL,
+  BranchCode int,
+  Series varchar(20),
+  StartNo int,
+  Pages smallint,
+  NoOfBooks smallint,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthoriseDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LooseChequeBook (
+  Auto int NOT NULL,
+  BranchCode int,
+  Series varchar(20),
+  StartPage int,
+  Pages smallint,
+  IssueDate datetime,
+  IssueOperator int,
+  IssueSupervisor int,
+  RefDate datetime,
+  RefOperator int,
+  RefSupervisor int,
+  PaidInd varchar(50),
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LostInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  CustCode int,
+  CurrencyCode varchar(5),
+  ChequeType int,
+  Series varchar(20),
+  StartNo int,
+  StartPage int,
+  Pages smallint,
+  NoOfBooks smallint,
+  EntryDate datetime,
+  UserId int,
+  Operator int,
+  IssueDate datetime,
+  IssueBy int,
+  IssueAuthorised smallint,
+  DispatchDate datetime,
+  DispatchBy int,
+  DispatchThru varchar(50),
+  DispatchRegNo varchar(50),
+  DispatchAuthorised smallint,
+  HOInd smallint,
+  IsHOEntry smallint,
+  ReferStr varchar(100),
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -287,3 +287,47 @@ CREATE TABLE TrnClgDetails (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+
+-- Inward cheques with their images, taken from the clearing house file and exported back
+-- (dIWChqDetails, dIWChqImage).
+CREATE TABLE IWChqDetails (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  ChqNo int,
+  ChqDate datetime,
+  Amount money,
+  BankCode int,
+  CityCode int,
+  BrCode varchar(20),
+  BrAlphaCode varchar(20),
+  BCBCode varchar(20),
+  BookingBCBCode varchar(20),
+  RBIClgCode int,
+  FrontImgFileName varchar(200),
+  FrontImgSize int,
+  FrontImgDate datetime,
+  ImportedBy int,
+  ImportedDate datetime,
+  ImportedByRBI smallint,
+  ImportedDateRBI datetime,
+  Exported smallint,
+  ExportBy int,
+  ExportDate datetime,
+  ExportedToRBI smallint,
+  ExportToRBIBy int,
+  ExportToRBIDate datetime,
+  Varified smallint,
+  Returned smallint,
+  ReturnDate datetime,
+  ReturnReason int,
+  ReturnReasonDesc varchar(200),
+  Opr int,
+  Spr int,
+  AuthoDate datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

@@ -470,3 +470,30 @@ CREATE TABLE RemitTransaction (
   PRIMARY KEY (BranchCode, BatchNo)
 )
 GO
+
+-- Corrections of a remittance's favouring or constituent branch (bHistoryOfRemitCorr / dHistoryOfRemitCorr).
+CREATE TABLE HistoryOfRemitCorr (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  Acno numeric(18,0),
+  SubTrCode varchar(20),
+  InstAlpha varchar(20),
+  InstNo int,
+  POTrnAuto int,
+  TrnRemDetAuto int,
+  OldFavouring varchar(100),
+  NewFavouring varchar(100),
+  OldRemConstituentBranchCode int,
+  NewRemConstituentBranchCode int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryOpr int,
+  AuthoDate datetime,
+  AuthoNode int,
+  AuthoOpr int,
+  Authorised int,
+  Status int,
+  PRIMARY KEY (AutoNo)
+)
+GO

@@ -189,3 +189,68 @@ CREATE TABLE FDReprint (
   PRIMARY KEY (Auto)
 )
 GO
+-- Reasons a deposit receipt is printed again (dFDReprintReason).
+CREATE TABLE FDReprintReason (
+  FDPrintCode smallint NOT NULL,
+  FDPrintReason varchar(100),
+  Auto int,
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  Status smallint,
+  PRIMARY KEY (FDPrintCode)
+)
+GO
+-- Overdraft against deposits: the terms per account type (bTDODCControl / dTDODCCOntrol).
+CREATE TABLE FDODControl (
+  AcType int NOT NULL,
+  CurrencyCode varchar(5),
+  BaseType smallint,
+  Margin decimal(9,4),
+  MinMargin decimal(9,4),
+  MaxMargin decimal(9,4),
+  BaseIntRate decimal(9,4),
+  MinIntRate decimal(9,4),
+  MaxIntRate decimal(9,4),
+  PrematureIntRate smallint,
+  InstType int,
+  NoOfInstallments int,
+  NextInstAfterMonths int,
+  InstDateAsMatDate smallint,
+  FinalAdjustment int,
+  ODOnOtherFD smallint,
+  ODOnGovtSecurity smallint,
+  PRIMARY KEY (AcType)
+)
+GO
+-- Interest projected over a deposit's periods with the TDS on it (dTDSRatePattern, bFDInterest).
+CREATE TABLE InterestProjection (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  FromDate datetime NOT NULL,
+  ToDate datetime,
+  StartingDate datetime,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  CreateDate datetime,
+  ClearDate datetime,
+  InterestRate decimal(9,4),
+  MinRate decimal(9,4),
+  MaxRate decimal(9,4),
+  Interest money,
+  DueInterest money,
+  TDSNo smallint,
+  TDSRate decimal(9,4),
+  TDSAmount money,
+  Remarks varchar(200),
+  CorrectionDate datetime,
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionRemark varchar(200),
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Acno, DepositNumber, FromDate)
+)
+GO

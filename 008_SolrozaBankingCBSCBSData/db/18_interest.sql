@@ -85,3 +85,63 @@ CREATE TABLE LockUnLockInterestRate (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Late-payment interest worked out on an account (bLateIntLog / dLateIntLog).
+CREATE TABLE LateIntLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  InstallmentNo int,
+  InstDate datetime,
+  PrincipleDue money,
+  InterestDue money,
+  LateDays int,
+  IntRate decimal(9,4),
+  LateInt money,
+  PenalInt money,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- An account's default rate and the rate set over it (dIntRateMasterDefault).
+CREATE TABLE IntRateMasterDefault (
+  Acno numeric(18,0) NOT NULL,
+  RateType smallint NOT NULL,
+  DefRate decimal(9,4),
+  NewRate decimal(9,4),
+  PRIMARY KEY (Acno, RateType)
+)
+GO
+-- Rate pick-up by customer category and by limit slab (dIntRatePickCategory, dIntRatePickLmtSlab;
+-- dIntRatePickSlab joins them).
+CREATE TABLE IntRatePickCategory (
+  PKCategory varchar(20) NOT NULL,
+  FKCode varchar(20),
+  Age varchar(20),
+  Sex varchar(10),
+  Staff varchar(10),
+  Grade varchar(20),
+  EffFromDate datetime,
+  EffToDate datetime,
+  PRIMARY KEY (PKCategory)
+)
+GO
+CREATE TABLE IntRatePickLmtSlab (
+  PKLmtSlab varchar(20) NOT NULL,
+  FKSlab varchar(20),
+  Auto int,
+  SlabFrom money,
+  SlabTo money,
+  DefaultPLRPattern smallint,
+  PRIMARY KEY (PKLmtSlab)
+)
+GO
+-- The debit-interest calculation frequency of an account type (dInterestCalFreqPara).
+CREATE TABLE InterestCalcFreqPara (
+  AcType smallint NOT NULL,
+  CurrencyCode varchar(5) NOT NULL,
+  DrFreq smallint,
+  PRIMARY KEY (AcType, CurrencyCode)
+)
+GO

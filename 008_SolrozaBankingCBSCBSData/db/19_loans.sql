@@ -270,3 +270,80 @@ CREATE TABLE LoanPreCloser (
   Status smallint
 )
 GO
+
+-- Interest rebate worked out on a regularly paid loan (dLoanRebate; bLoanRebate passes it and
+-- bAcTypeTransfer repoints it).
+CREATE TABLE LoanRebate (
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  CalcDate datetime NOT NULL,
+  IntApplyDate datetime,
+  Amount money,
+  AmountRec money,
+  LastDtRec datetime,
+  InstalmentDate datetime,
+  PaymentDate datetime,
+  InstRegular smallint,
+  InterestPaidRegular money,
+  RebatePer decimal(9,4),
+  PRIMARY KEY (AcNo, BranchCode, CalcDate)
+)
+GO
+-- Recoveries of a loan's advance (bAcTypeTransfer / dLoanAdvRecovery).
+CREATE TABLE LoanAdvRecovery (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  AdjustmentType smallint,
+  Amount money,
+  Charges money,
+  SysCalcCharges money,
+  ChargesCommPattern int,
+  ChargesCommSubPattern int,
+  STChargesVoucherInfo varchar(200),
+  NewInstAmt money,
+  NewNoOfInstalment int,
+  ScrollID int,
+  TDBatchNumber int,
+  RefDailyAutoNo int,
+  RefCashierAutoNo int,
+  EntryDate datetime,
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthoriseDate datetime,
+  AuthorisedNode int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Guarantee cover of a loan (a credit guarantee scheme) and its claims (dLoanGuarantee).
+CREATE TABLE LoanGuarantee (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  GuaranteedBy int,
+  GuaranteeAmount money,
+  BankCode smallint,
+  CBCode int,
+  CBrCode int,
+  ClaimAmount money,
+  ClaimDate datetime,
+  ClaimRemarks varchar(200),
+  MarkBy int,
+  MarkDate datetime,
+  MarkNode int,
+  MarkStatus smallint,
+  DailyAuto int,
+  TDBatchNumber int,
+  EntryNode int,
+  Opr int,
+  Spr int,
+  AuthoNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

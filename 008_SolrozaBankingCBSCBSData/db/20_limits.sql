@@ -254,3 +254,24 @@ GO
 -- data whose code is a security nature).
 INSERT INTO SecurityNature (Code, Descr, BaseCode, InsuranceReqd, LangID) VALUES (1, 'GOLD ORNAMENTS', 1, 0, 'EN-US')
 GO
+
+-- Reviews of a limit falling due (bLimitReviewTrn / dLimitReviewTrn).
+CREATE TABLE LimitReviewTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  LimitNo int,
+  DueDate datetime,
+  ReveiewDate datetime,
+  ReveiewBy int,
+  ScrutinyReq smallint,
+  ScrutinyDetails varchar(500),
+  DocumentDetails varchar(500),
+  Remarks varchar(200),
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -277,3 +277,67 @@ CREATE TABLE ChargesMaster (
   PRIMARY KEY (ChargesNo)
 )
 GO
+
+-- A locker let to another customer, and a locker moved to another type (dLockerHolderChange,
+-- dLockerTypeChange); the rent a type charged before a change (dLockerBranchParameter).
+CREATE TABLE LockerHolderChange (
+  Auto int IDENTITY(1,1) NOT NULL,
+  LockerAuto int,
+  OldCustomerNumber int,
+  NewCustomerNumber int,
+  EntryDate datetime,
+  EntryNode varchar(20),
+  Operator int,
+  AuthoDate datetime,
+  AuthoNode varchar(20),
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LockerTypeChange (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  LockerNumber int,
+  LockerType varchar(10),
+  NewLockerType varchar(10),
+  EntryDate datetime,
+  EntryNode varchar(20),
+  Operator int,
+  AuthoDate datetime,
+  AuthoNode varchar(20),
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LockerRentHistory (
+  Auto int NOT NULL,
+  BranchCode int,
+  LockerType varchar(10),
+  TrnDate datetime,
+  OldPeriod smallint,
+  NewPeriod smallint,
+  OldLockerRent money,
+  NewLockerRent money,
+  Operator int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Locker rent by branch, type and rent period (dLockerBranchSUBPara).
+CREATE TABLE LockerBranchSUBPara (
+  BranchCode int NOT NULL,
+  LockerType varchar(10) NOT NULL,
+  RentPeriod smallint NOT NULL,
+  LockerRent money,
+  StaffRent money,
+  EffectiveDate datetime,
+  ExpiryDate datetime,
+  Opr int,
+  EntryNode int,
+  CorrOpr int,
+  CorrNode int,
+  PRIMARY KEY (BranchCode, LockerType, RentPeriod)
+)
+GO

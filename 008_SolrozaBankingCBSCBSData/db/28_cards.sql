@@ -488,3 +488,33 @@ CREATE TABLE IBUserActivationEntry (
   PRIMARY KEY (Auto)
 )
 GO
+-- Internet-banking menu rights of a user on an account (dIBMenuRights).
+CREATE TABLE IBMenuRights (
+  UserId varchar(50) NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  AccessRights varchar(100),
+  PRIMARY KEY (UserId, AcNo)
+)
+GO
+-- Credit cards issued through the mobile (GPRS) channel (dGPRSCreditCardMaster).
+CREATE TABLE GPRSCreditCardMaster (
+  Auto int NOT NULL,
+  BranchCode int,
+  CustNo int,
+  CardNumber varchar(20),
+  CardType smallint,
+  Currency varchar(5),
+  EmbossLine1 varchar(100),
+  BirthPlace varchar(100),
+  ActivationDate datetime,
+  ExpiryDate datetime,
+  CreditLimit money,
+  CashLimit money,
+  AvailableCreditLimit money,
+  AvailableCashLimit money,
+  BilledAmount money,
+  MinimumAmountDue money,
+  PaymentDueDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -83,3 +83,12 @@ CREATE TABLE SuspiciousCustomer (
   PRIMARY KEY (autoid)
 )
 GO
+
+-- Authorities that order a customer black-listed (bInstructingAuthority / dInstructingAuthority;
+-- BlackListedCustomers.InstructingAuthority names one).
+CREATE TABLE InstructingAuthority (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

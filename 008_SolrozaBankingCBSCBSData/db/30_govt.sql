@@ -199,3 +199,15 @@ GO
 -- Service types have no screen of their own in the library: the one the utility job pays.
 INSERT INTO UtilServiceType (Code, Descr, LangId) VALUES (1, 'ELECTRICITY', 'en-US')
 GO
+
+-- Government challans and the heads each may be paid under (bGovtChallanMaster / dGovtChallanMaster).
+CREATE TABLE GovtChallanMaster (
+  ChallanNo smallint NOT NULL,
+  ChallanDesc varchar(100),
+  MinorHeadAllowed varchar(200),
+  GovtHeadAllowed varchar(200),
+  GovtSubHeadAllowed varchar(200),
+  ReqPANTAN smallint,
+  PRIMARY KEY (ChallanNo)
+)
+GO
