@@ -7,7 +7,8 @@ Imports Solroza.Banking.CBS.Enums
 ' rate of 4% from 1-Oct-2026 (bRateMaster); the interest run's options checked (bIntCalc) and the
 ' credit interest of the quarter to 31-Dec worked out day by day on their balances (bSBCAintCal) and
 ' stored on the account (party effect), then applied to each account (bIntApply.ApplyIntForAcNo) by an
-' interest-applied voucher (type 1010).
+' interest-applied voucher (type 1010). Then a cash-credit account's debit interest, worked out and
+' applied, which also enters it in the account's interest master (bIntApply.fTrsfDataToInterestMaster).
 Public Class InterestJobTests
 
     Private Const FundHead As Double = 1019999001801
@@ -65,7 +66,40 @@ Public Class InterestJobTests
             ' The credit is an interest-applied voucher (type 1010, as the savings interest certificate reads it).
             Assert.Equal(1010, CInt(Rows("select vouchertype from dailytransactions where crdr = 3 and particulars like 'Normal Cr. Int.%' and acno = " & sb).Rows(0)(0)))
         Next
+
+        ' A cash-credit account (type 40, base type 4) drawn 30000 within its limit of 50000, at a debit
+        ' rate of 12% from 1-Oct-2026: its debit interest of the 18 days to 31-Dec is worked out on the
+        ' debit balance (bCCODIntCal) and applied (bIntApply, debit interest ticked), which also moves it
+        ' into the account's interest master (InterestMaster: nature 1, debit interest, as on the quarter end).
+        FirstEntryByTransfer(CcType)
+        LoanJobTests.MaxLimitPerAccount(CcType, 500000D)
+        Dim cc As Double = LoanJobTests.OpenAccount("ANIL DESAI", CcType, 0)
+        Dim lmt As bLimitAccount = LoanJobTests.Limit(cc, 50000D)
+        Assert.True(lmt.IsValid(), lmt.ErrorStr)
+        Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, cc, 1S, 2))
+        Dim draw As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(draw.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(cc, FundHead, 30000D), LoanJobTests.Br), draw.ErrorStr)
+        Assert.True(New bRateMaster With {.BranchCode = LoanJobTests.Br, .Acno = cc, .AdditionDate = LoanJobTests.WorkingDate, .EffectiveDate = #10/1/2026#,
+            .ExpiredDate = DBNull.Value, .DebitAmount1 = 99999999D, .DebitRate1 = 12D, .Operator_Renamed = 1, .Authorised = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim ccCalc As New bCCODIntCal With {.UserStartDate = LoanJobTests.WorkingDate, .UserEndDate = QuarterEnd, .EndDate = QuarterEnd, .ChkDebit = 1, .PartyEffect = 1}
+        ccCalc.fFindLoanInt(cc)
+        Dim ccAc As New bAccounts
+        Assert.True(ccAc.GetRecord(cc))
+        Dim drInt As Decimal = ccAc.AccountMaster.DrInterest
+        Assert.Equal(177.53D, drInt)
+        ' The debit application saves its detail row through a procedure the client creates.
+        Dim msg As String = ""
+        Assert.True(New dIntCalc().CreateIntdetailusUpdateStoredProc(msg), msg)
+        Dim drApply As New bIntApply With {.OperatorID = 1, .EntryNode = 3, .ChkApplyDrInt = 1}
+        drApply.ApplyIntForAcNo(cc, QuarterEnd)
+        Dim im As DataTable = Rows("select intnature, amount, netamount, effdate, intapplydate from interestmaster where acno = " & cc)
+        Assert.Equal(1, im.Rows.Count)
+        Assert.Equal({1D, drInt, drInt}, {CDec(im.Rows(0)("intnature")), CDec(im.Rows(0)("amount")), CDec(im.Rows(0)("netamount"))})
+        Assert.Equal(QuarterEnd, CDate(im.Rows(0)("intapplydate")))
     End Sub
+
+    Private Const CcType As Short = 40
 
     ' The savings type's interest-paid head, set once.
     Private Shared Sub InterestPaidHead()
