@@ -331,3 +331,17 @@ CREATE TABLE IWChqDetails (
   PRIMARY KEY (BranchCode, TrnDate, Auto)
 )
 GO
+-- Inward collection (ICC) batches: the slip's totals against which the cheques are entered (dICC).
+CREATE TABLE ICCSlipEntry (
+  BatchId int NOT NULL,
+  BranchCode int,
+  SlipAmount money,
+  TotalCheques int,
+  BankCode int,
+  ICCType smallint,
+  OwnBranch int,
+  SendingBank int,
+  Status smallint,
+  PRIMARY KEY (BatchId)
+)
+GO

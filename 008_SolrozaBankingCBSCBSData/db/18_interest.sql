@@ -145,3 +145,12 @@ CREATE TABLE InterestCalcFreqPara (
   PRIMARY KEY (AcType, CurrencyCode)
 )
 GO
+-- Interest due on an advance but taken up after the application date (bIntApply.sPostDataForFwdInt).
+CREATE TABLE ForwardInt (
+  Acno numeric(18,0),
+  IntApplyDate datetime,
+  IntNature smallint,
+  Amount money,
+  EffDate datetime
+)
+GO

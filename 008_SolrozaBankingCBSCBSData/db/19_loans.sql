@@ -347,3 +347,40 @@ CREATE TABLE LoanGuarantee (
   PRIMARY KEY (Auto)
 )
 GO
+-- Loans whose recovery notice stops withdrawals (dNewDate marks the loan and its service-charge
+-- account at day begin and restores their statuses when unmarked).
+CREATE TABLE LoanCollectionWithdrawalStop (
+  LoanAcNo numeric(18,0),
+  DrServiceChgAcno numeric(18,0),
+  MarkDate datetime,
+  UnMarkDate datetime,
+  Notice1RerNo int,
+  LoanAcStatus smallint,
+  DrAcStatus smallint
+)
+GO
+-- Loan term codes of the account types (AccountType.LoanTerm; a statistics code table).
+CREATE TABLE LoanTerm (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Charges raised on an overdue loan for a period (bLoanODChargesHistory / dLoanODChargesHistory).
+CREATE TABLE LoanODChargesHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  FromDate datetime,
+  ToDate datetime,
+  LastApplyDate datetime,
+  DueInstalment int,
+  NetDue money,
+  Percentage decimal(9,4),
+  Charges money,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -275,3 +275,50 @@ CREATE TABLE LimitReviewTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Documents scanned against a lien, entered and passed (dLien).
+CREATE TABLE LienDocuments (
+  DocId int IDENTITY(1,1) NOT NULL,
+  LienAuto int,
+  FileName varchar(200),
+  Document image,
+  IsForCancel smallint,
+  EntryDate datetime,
+  EntryOpr int,
+  AuthoDate datetime,
+  AuthoTime datetime,
+  AuthoNode int,
+  AuthoOpr int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (DocId)
+)
+GO
+-- The gold of a loan's security packed in bags, item by item (dInsuranceDetails; written by position).
+CREATE TABLE GoldBagMaster (
+  BranchCode int,
+  AcNo numeric(18,0) NOT NULL,
+  SecurityNo int NOT NULL,
+  BagNo int NOT NULL,
+  SrNo int NOT NULL,
+  ItemCode int,
+  Qty int,
+  Weight decimal(18,3),
+  Operator int,
+  EntryTime datetime,
+  Status smallint,
+  GrossWeight decimal(18,3),
+  PRIMARY KEY (AcNo, SecurityNo, BagNo, SrNo)
+)
+GO
+-- Temporary overdraft limits asked for an account, waiting to be approved (dTODEntryParameter).
+CREATE TABLE LimitApproval (
+  AcNo numeric(18,0),
+  LimitNumber int,
+  Amount money,
+  CurrencyCode varchar(5),
+  EntryOpr int,
+  EntryNode int,
+  EntryDatetime datetime,
+  Status smallint
+)
+GO

@@ -203,3 +203,39 @@ CREATE TABLE LoanRepaySchHistory (
   Interest money, CreditAmount money, RepaySchdNo smallint, PrincipleBreakUp money, Principlerecv money, InterestRecv money
 )
 GO
+
+-- NPA classification projected ahead for an account (dINPAAcMaster, dNpaCal; the NPA projection
+-- report of clsReport5 reads it).
+CREATE TABLE iNPAProjectedAcMaster (
+  Auto int NOT NULL,
+  Branchcode int,
+  Acno numeric(18,0),
+  DateofCal datetime,
+  EffDate datetime,
+  NormalDate datetime,
+  Projecteddate datetime,
+  NpaCode smallint,
+  NPASubCode smallint,
+  NpaReasion1 smallint, NpaReasion2 smallint, NpaReasion3 smallint, NpaReasion4 smallint, NpaReasion5 smallint,
+  NpaReasion6 smallint, NpaReasion7 smallint, NpaReasion8 smallint, NpaReasion9 smallint, NpaReasion10 smallint,
+  DocRenewalPrd int,
+  LmtRenewalPrd int,
+  OverDueInstallmentPrd int,
+  OverDueInterestPrd int,
+  ExcessDPPrd int,
+  StockRenPrd int,
+  DueInterestChgRecPrd int,
+  NoofOverDueInstalment int,
+  OverdueAmt money,
+  SanctionLimit money,
+  DrawingPower money,
+  OverdueInterest money,
+  OverduePenal money,
+  MinAmtToRecover money,
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsReversed smallint,
+  PRIMARY KEY (Auto)
+)
+GO

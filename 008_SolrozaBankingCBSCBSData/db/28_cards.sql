@@ -518,3 +518,80 @@ CREATE TABLE GPRSCreditCardMaster (
   PRIMARY KEY (Auto)
 )
 GO
+-- Financial-inclusion cards of daily-deposit accounts, exported to the card maker and their numbers
+-- imported back; a lost card's number moved to FiCardLostDetails (dCustomer).
+CREATE TABLE FICardDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  CardNo numeric(18,0),
+  Exported smallint,
+  ExportBy int,
+  ExpDate datetime,
+  ImpBy int,
+  ImpDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE FiCardLostDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  RefAuto int,
+  AcNo numeric(18,0),
+  CardNo numeric(18,0),
+  LostDate datetime,
+  LostRemark varchar(200),
+  LostBy int,
+  ReValidDate datetime,
+  ReValidRemark varchar(200),
+  ReValidBy int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Nominee changes asked for through internet banking, waiting to be taken up (dNominees).
+CREATE TABLE IBNominees (
+  IBAuto int IDENTITY(1,1) NOT NULL,
+  NomineeAuto int,
+  BranchCode int,
+  Acno numeric(18,0),
+  Name varchar(100),
+  RelationCode smallint,
+  BirthDate datetime,
+  NomineeNo smallint,
+  Percentage decimal(9,4),
+  Status smallint,
+  ReqRecDate datetime,
+  ReqStatus smallint,
+  ReqSupervisor int,
+  ReqProcessTime datetime,
+  PRIMARY KEY (IBAuto)
+)
+GO
+-- Internet/mobile banking PINs generated and printed for a customer (dIBUserMaster, dMBUserMaster).
+CREATE TABLE IBPinGenerateHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  PinType varchar(10),
+  CustId int,
+  UserID varchar(50),
+  OldPin varchar(100),
+  NewPin varchar(100),
+  GenerateTime datetime,
+  WorkingDate datetime,
+  Oprerator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE IBPinPrintHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  PinType varchar(10),
+  CustId int,
+  UserID varchar(50),
+  PrintTime datetime,
+  WorkingDate datetime,
+  Oprerator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO

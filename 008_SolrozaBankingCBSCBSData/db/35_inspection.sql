@@ -64,3 +64,10 @@ CREATE TABLE InspectionTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Accounts whose statements came back undelivered; the statement runs by frequency skip them
+-- (dAccounts, dDailytransactions, dJointNames, dLimitAccount, dIntRateMaster).
+CREATE TABLE IOReturn (
+  Acno numeric(18,0),
+  Status smallint
+)
+GO

@@ -7,3 +7,16 @@ CREATE TABLE StoredProcParameters (
     Status tinyint NULL
 )
 GO
+
+-- Loan type headings the society reports group account types under (clsSociety; ActypeMap.MapCode).
+CREATE TABLE LoanTypeHeader (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+-- Accounts left out of the large cash transaction report (ClsReportHO).
+CREATE TABLE LCTRExcludeAcNo (
+  AcNo numeric(18,0)
+)
+GO
