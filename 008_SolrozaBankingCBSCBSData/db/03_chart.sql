@@ -1339,3 +1339,107 @@ CREATE TABLE FRateApproval (
   PRIMARY KEY (AutoId)
 )
 GO
+
+-- The day's automatic (FRI) transfer vouchers copied from DailyTransactions by position (bFriTrans);
+-- the token-marked ones are posted again on the next day by dNewDate, then the table is emptied.
+CREATE TABLE FriTransTrn (
+  Auto int,
+  TrnDate datetime,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Status tinyint,
+  Type smallint,
+  CrDr tinyint,
+  Amount money,
+  WorkingBalance money,
+  Particulars varchar(2000),
+  AcType smallint,
+  LedgerNumber smallint,
+  ChequeNumber int,
+  ChequeAlpha varchar(6),
+  ChequeDate datetime,
+  PassingIndicator tinyint,
+  LoanAdjIndicator smallint,
+  FriTransIndicator tinyint,
+  VoucherNumber int,
+  VoucherTakenFrom smallint,
+  VoucherType smallint,
+  ScrollID int,
+  TokenID varchar(40),
+  TDBatchNumber int,
+  CashierAuto int,
+  CashierOption tinyint,
+  AdviceFlag tinyint,
+  DenominationFlag tinyint,
+  SystemGenerated tinyint,
+  CorrectionInd smallint,
+  CorrectionTime datetime,
+  CorrectionOperator int,
+  CorrectionAuthoriser int,
+  CorrectionNode smallint,
+  ValueDate datetime,
+  PrintedInPassBook tinyint,
+  EntryTime datetime,
+  EntryNode smallint,
+  AuthorisationTime datetime,
+  AuthorisationNode smallint,
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  ChannelID smallint,
+  ChannelSubID smallint,
+  PrintAdvice tinyint,
+  PrintVoucher tinyint,
+  PrintReceipt tinyint,
+  PrintImmediate tinyint,
+  TransactionCode int,
+  RejectCode smallint,
+  ActualCharge money,
+  OffLineInd tinyint,
+  FundsTrf tinyint,
+  DeleteFlag tinyint,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(15,6),
+  CurrencyAmount money
+)
+GO
+-- The foreign-currency GL heads revalued for a period at the change in the currency's rate
+-- (dFriTrans.GLRevaluation, written by position; clsReport3 prints it).
+CREATE TABLE GLRevaluation (
+  PreviousStartDate datetime,
+  StartDate datetime,
+  EndDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  OpeningBalance money,
+  ClosingBalance money,
+  CurrencyCode varchar(10),
+  OpeningRate decimal(15,6),
+  ClosingRate decimal(15,6),
+  ProfitLoss money
+)
+GO
+-- Each branch's foreign-currency positions at the day's cable rate (dFriTrans; clsReport5 prints them).
+CREATE TABLE ForexUnRealizedDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  CurrencyCode varchar(10),
+  BranchCode int,
+  PositionAcNo numeric(18,0),
+  Balance money,
+  CableRate decimal(15,6),
+  BalanceInBaseCurrency money,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Transfer rules of the automatic (FRI) transfers: from head, to head (bFriTransMaster / dFriTransMaster).
+CREATE TABLE FriTransMaster (
+  Auto int NOT NULL,
+  FromAcNo numeric(18,0),
+  ToAcNo numeric(18,0),
+  TransferIndicator varchar(10),
+  IsReverse smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -121,3 +121,108 @@ CREATE TABLE TrnCurrencyConversion (
   PRIMARY KEY (Auto, BranchCode)
 )
 GO
+
+-- Foreign-currency receipts and payments over the counter: the deal (bReceiptPayment /
+-- dReceiptPayment) and its currency legs, each posted through the cashier (DailyAuto); the
+-- currency desk's GL heads per currency (FControl).
+CREATE TABLE FReceiptPayment (
+  CurrencyDate datetime NOT NULL,
+  RefNo varchar(20) NOT NULL,
+  Type varchar(10) NOT NULL,
+  BranchCode varchar(10),
+  SubCode varchar(20),
+  PartyCode varchar(20),
+  CbsAccountNo varchar(20),
+  AcNo numeric(18,0),
+  PartyName varchar(100),
+  PartyAddress1 varchar(100),
+  PartyAddress2 varchar(100),
+  PartyAddress3 varchar(100),
+  PartyCurrency varchar(5),
+  PassportNo varchar(50),
+  IssuePlace varchar(100),
+  PassIssueDate datetime,
+  PassExpDate datetime,
+  NationalId varchar(50),
+  Email varchar(100),
+  BeneficiaryCode int,
+  CurrencyCode varchar(5),
+  PayCurrencyCode varchar(5),
+  CrLedgerCode varchar(20),
+  DrLedgerCode varchar(20),
+  ChargesCode varchar(20),
+  Narration1 varchar(200),
+  Narration2 varchar(200),
+  ECFlag varchar(5),
+  Amount money,
+  Rate decimal(18,6),
+  BuyingRate decimal(18,6),
+  SellingRate decimal(18,6),
+  RateChangeRefNo int,
+  Commission money,
+  NetEqual money,
+  RsEqual money,
+  EEFCAAmount money,
+  MarketAmt money,
+  RrType smallint,
+  TrnNature int,
+  TrnType int,
+  TrnSubType int,
+  Operator int,
+  OprRunDate datetime,
+  EntryNode int,
+  Supervisor int,
+  SupRunDate datetime,
+  AuthoNode int,
+  AuthoInd int,
+  Status int,
+  PRIMARY KEY (CurrencyDate, RefNo, Type)
+)
+GO
+CREATE TABLE FReceiptPaymentdet (
+  CurrencyDate datetime NOT NULL,
+  RefNo varchar(20) NOT NULL,
+  Type varchar(10) NOT NULL,
+  BranchCode varchar(10),
+  AcNo numeric(18,0),
+  RPType smallint,
+  CurrencyCode varchar(5),
+  RecCurrency varchar(5),
+  PayCurrency varchar(5),
+  Amount money,
+  Rate decimal(18,6),
+  BuyingRate decimal(18,6),
+  SellingRate decimal(18,6),
+  ApprovRate decimal(18,6),
+  ApproveBuyingRate decimal(18,6),
+  ApproveSellingRate decimal(18,6),
+  Commission money,
+  NetEqual money,
+  DailyAuto int NOT NULL,
+  ScrollID int,
+  TDBatchNumber int,
+  Remarks varchar(200),
+  AuthoInd int,
+  Status int,
+  PRIMARY KEY (CurrencyDate, RefNo, Type, DailyAuto)
+)
+GO
+CREATE TABLE FControl (
+  GP_Currency varchar(5) NOT NULL,
+  CTC_GLFgnCurrencyPurchase numeric(18,0),
+  CTC_GLCentralOfficeIBITAcNo numeric(18,0),
+  GP_DayEndFlag varchar(1),
+  GP_LastDate datetime,
+  GP_CurrentDate datetime,
+  PRIMARY KEY (GP_Currency)
+)
+GO
+-- The party master of the currency desk, read for a party's address (dReceiptPayment).
+CREATE TABLE FPartyMst (
+  BranchCode varchar(20) NOT NULL,
+  Add1 varchar(100),
+  Add2 varchar(100),
+  Add3 varchar(100),
+  PRIMARY KEY (BranchCode)
+)
+GO

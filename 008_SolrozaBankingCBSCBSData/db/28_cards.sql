@@ -595,3 +595,18 @@ CREATE TABLE IBPinPrintHistory (
   PRIMARY KEY (Auto)
 )
 GO
+-- Payments to and purchases on a mobile-channel credit card (dTrnIBPayments, dGPRSCreditCardTrn).
+CREATE TABLE GPRSCreditCardTrn (
+  Auto int NOT NULL,
+  CardNumber varchar(20),
+  TrnDate datetime,
+  CrDr smallint,
+  Amount money,
+  DebitAcNo numeric(18,0),
+  POSNO varchar(20),
+  Particulars varchar(200),
+  Scrollid int,
+  Billed smallint,
+  PRIMARY KEY (Auto)
+)
+GO
