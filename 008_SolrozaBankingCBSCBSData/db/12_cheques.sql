@@ -218,3 +218,23 @@ CREATE TABLE LostInwardChqTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Cheque book stock received at head office for a branch (bHoInwardChqTrn / dHOInwardChqTrn).
+CREATE TABLE HOInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  ChequeType int,
+  Series varchar(20),
+  StartNo int,
+  Pages smallint,
+  NoOfBooks int,
+  LastIssuedStartNo int,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  AuthoDate datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -497,3 +497,39 @@ CREATE TABLE HistoryOfRemitCorr (
   PRIMARY KEY (AutoNo)
 )
 GO
+-- Checks run on a file uploaded for processing (ECS/RTGS and other imports), per process type, and
+-- each file's result (dFileUploadValidationControl).
+CREATE TABLE FileCheckingParameter (
+  ProcessType int NOT NULL,
+  FileAccessChecking smallint,
+  VirusChecking smallint,
+  ExtensionChecking smallint,
+  SizeChecking smallint,
+  DuplicateChecking smallint,
+  ArchivePath varchar(200),
+  PRIMARY KEY (ProcessType)
+)
+GO
+CREATE TABLE FileControlHistory (
+  SrNo int IDENTITY(1,1) NOT NULL,
+  UploadDate datetime,
+  FileName varchar(200),
+  FileHash varchar(100),
+  ProcessType int,
+  IsFileAccessChecking smallint,
+  IsVirusInfected smallint,
+  IsDeleted smallint,
+  IsExtensionCheckingFailed smallint,
+  IsDuplicate smallint,
+  IsSizeCheckingFailed smallint,
+  IsProcessed smallint,
+  ArchivalPath varchar(200),
+  PassingLevel int,
+  UserId int,
+  IpAddress varchar(50),
+  Status int,
+  AppServerName varchar(100),
+  RefNo varchar(50),
+  PRIMARY KEY (SrNo)
+)
+GO

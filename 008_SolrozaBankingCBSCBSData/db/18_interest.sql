@@ -65,6 +65,9 @@ CREATE TABLE InterestCalcHistory (
   PenalProdDays int,
   DrBalance money,
   TaxOnCrInt money,
+  PerquisiteIntRate decimal(9,4),
+  PerquisiteInterest money,
+  MinDebitInt money,
   PRIMARY KEY (Auto)
 )
 GO
@@ -152,5 +155,82 @@ CREATE TABLE ForwardInt (
   IntNature smallint,
   Amount money,
   EffDate datetime
+)
+GO
+-- The day-by-day interest rows moved out of InterestCalcHistory once applied (dIntCalc, by position).
+CREATE TABLE InterestCalcHistoryLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  UserInputStDate datetime,
+  UserInputEndDate datetime,
+  IntFromDate datetime,
+  IntToDate datetime,
+  CrPattern smallint,
+  ProductDate datetime,
+  MonthID smallint,
+  DrawingPower money,
+  CrProduct money,
+  CrRate decimal(9,4),
+  CrInterestAmt money,
+  DrProduct money,
+  DrRate decimal(9,4),
+  DrInterestAmt money,
+  AgClgProduct money,
+  AgClgRate decimal(9,4),
+  AgClgInterestAmt money,
+  PnlProduct money,
+  PnlRate decimal(9,4),
+  PnlInterestAmt money,
+  IntCalcDate datetime,
+  IntApplyDate datetime,
+  ReportDesc varchar(100),
+  InterestIndCr smallint,
+  InterestIndDr smallint,
+  InterestIndPenal smallint,
+  DrProdDays int,
+  AgClgProdDays int,
+  PenalProdDays int,
+  DrBalance money,
+  TaxOnCrInt money,
+  PerquisiteIntRate decimal(9,4),
+  PerquisiteInterest money,
+  MinDebitInt money,
+  PRIMARY KEY (Auto)
+)
+GO
+-- What an interest application applied, per branch, account type and currency (dIntCalc).
+CREATE TABLE IntApplyAcknowledgement (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcType int,
+  CurrencyCode varchar(10),
+  ApplyDate datetime,
+  IsCrInt smallint,
+  IsDrInt smallint,
+  IsAgClgInt smallint,
+  IsPenalInt smallint,
+  IsIntInd7 smallint,
+  IsAccumtInt smallint,
+  NoOfAc int,
+  NormalDrInt money,
+  NormalCrInt money,
+  NormalAgClgInt money,
+  NormalPenalInt money,
+  TaxOnCrInt money,
+  IntInd7 money,
+  PenalIntInd7 money,
+  NPAIntInd7 money,
+  AccumDrIntProv money,
+  TaxOnDrInt money,
+  AccumCrIntProv money,
+  TDBatchNo int,
+  EntryOpr int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryTime datetime,
+  IntAppFrom smallint,
+  SingleIntAppBranch int,
+  AcNo numeric(18,0),
+  PRIMARY KEY (AutoNo)
 )
 GO

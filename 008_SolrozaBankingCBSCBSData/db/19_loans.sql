@@ -384,3 +384,34 @@ CREATE TABLE LoanODChargesHistory (
   PRIMARY KEY (Auto)
 )
 GO
+-- Fixed-then-floating rate patterns of loans: up to ten periods in months from the first
+-- instalment, each with its rate (bLoanRatePatternFixedFloat / dLoanRatePatternFixedFloat).
+CREATE TABLE LoanRatePatternFixedFloat (
+  Code int NOT NULL,
+  Description varchar(100),
+  Month int,
+  Upto1 int, Rate1 decimal(9,4),
+  Upto2 int, Rate2 decimal(9,4),
+  Upto3 int, Rate3 decimal(9,4),
+  Upto4 int, Rate4 decimal(9,4),
+  Upto5 int, Rate5 decimal(9,4),
+  Upto6 int, Rate6 decimal(9,4),
+  Upto7 int, Rate7 decimal(9,4),
+  Upto8 int, Rate8 decimal(9,4),
+  Upto9 int, Rate9 decimal(9,4),
+  Upto10 int, Rate10 decimal(9,4),
+  Status smallint,
+  PRIMARY KEY (Code)
+)
+GO
+-- Charges on an overdue loan by instalments overdue, per account type (bLoanChargePattern / dLoanChargePattern).
+CREATE TABLE LoanChargePattern (
+  Auto int NOT NULL,
+  SrNo int NOT NULL,
+  AcType smallint NOT NULL,
+  FromInst smallint,
+  ToInst smallint,
+  Percentage decimal(9,4),
+  PRIMARY KEY (AcType, SrNo)
+)
+GO

@@ -341,3 +341,33 @@ CREATE TABLE LockerBranchSUBPara (
   PRIMARY KEY (BranchCode, LockerType, RentPeriod)
 )
 GO
+-- Lockers whose operation is stopped and later released (dLockerAccount; clsReport3 prints them).
+CREATE TABLE LockerOprStopHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  StopMarkedBy int,
+  StopMarkedDate datetime,
+  StopMarkedTime datetime,
+  MarkReason varchar(200),
+  StopUnMarkedBy int,
+  StopUnMarkedDate datetime,
+  StopUnMarkedTime datetime,
+  UnMarkReason varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Lockers by branch and type counted by status on a date (dLocker.TransferForLockerSummary).
+CREATE TABLE LockerHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  LockerType varchar(10),
+  Vacant int,
+  Allotment int,
+  Surrenderd int,
+  Freezed int,
+  Removed int,
+  PRIMARY KEY (Auto)
+)
+GO

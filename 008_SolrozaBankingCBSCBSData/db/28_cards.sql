@@ -610,3 +610,16 @@ CREATE TABLE GPRSCreditCardTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Transfers made through internet banking, leg by leg (dIBUserMaster reads them for its reports).
+CREATE TABLE IBTrnLog (
+  TrnDate datetime,
+  TScrollId int,
+  Acno numeric(18,0),
+  CrDr varchar(2),
+  Amount money,
+  CurrencyCode varchar(10),
+  Particulars varchar(200),
+  ModuleType smallint,
+  Status smallint
+)
+GO

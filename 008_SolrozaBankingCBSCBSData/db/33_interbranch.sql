@@ -153,3 +153,16 @@ CREATE TABLE IBITDetails (
   PRIMARY KEY (Code)
 )
 GO
+-- Transactions put through at a branch on another branch's accounts, acknowledged by that branch
+-- (dDailytransactions.AcknowledgeDailyTrans; the branch day end counts the others).
+CREATE TABLE InterBranchApproved (
+  DailyAuto int,
+  TrnDate datetime
+)
+GO
+-- The head-office accounts the inter-branch advices are drawn on (dIBITTransactions).
+CREATE TABLE IBITHOAccounts (
+  Acno numeric(18,0),
+  CrDr smallint
+)
+GO

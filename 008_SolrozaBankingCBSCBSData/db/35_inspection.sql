@@ -71,3 +71,18 @@ CREATE TABLE IOReturn (
   Status smallint
 )
 GO
+-- Statements by e-mail stopped or changed for an account (dStatementByEmail; clsReport3 lists them).
+CREATE TABLE HistoryOfStatementByEmail (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  CustNo int,
+  TrnDate datetime,
+  EmailId varchar(100),
+  AdditionalEmailId varchar(100),
+  Frequency smallint,
+  PaymentDueDate datetime,
+  Disabled smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
