@@ -586,3 +586,50 @@ CREATE TABLE IMFCodeMaster (
   PRIMARY KEY (ID)
 )
 GO
+-- More statistics code tables of the range (dStatistics): freezing indicators, investor types, KPI
+-- factors, fund supporters, insurance companies (the insurance type master names one by CompCode).
+CREATE TABLE FreezingInd (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE InvestorType (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE KPIFactorMst (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE FundSupporter (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE InsuranceCompanyMaster (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Name varchar(100),
+  CompCode smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- The guarantors of loans (a credit guarantee corporation and the like) with the GL head their
+-- claims go to (dLoanGuaranteeMast; LoanGuarantee.GuaranteedBy names one).
+CREATE TABLE LoanGuaranteeMast (
+  Auto int NOT NULL,
+  Code smallint,
+  Descr varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Auto)
+)
+GO

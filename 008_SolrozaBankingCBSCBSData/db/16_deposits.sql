@@ -254,3 +254,17 @@ CREATE TABLE InterestProjection (
   PRIMARY KEY (Acno, DepositNumber, FromDate)
 )
 GO
+-- Deposit interest the day begin did not apply, with the reason (bFDInterest, by position; clsReport4 prints it).
+CREATE TABLE IntNotApplyRec (
+  IntApplyDate datetime,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Amount money,
+  Rate decimal(9,4),
+  Reason smallint,
+  ReasonDescr varchar(200),
+  IntFromDate datetime,
+  IntToDate datetime,
+  IntAmount money
+)
+GO

@@ -203,3 +203,31 @@ IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (Ac
 GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
 GO
+
+-- Account balances drawn for a lottery on the deposits, batch by batch (dLotteryGeneration).
+CREATE TABLE LotteryDataExtraction (
+  BatchId int,
+  BranchCode int,
+  AcNo numeric(18,0),
+  AcName varchar(100),
+  CustomerNumber int,
+  CutoffDateBalance money,
+  CurrentDateBalance money,
+  AcType smallint,
+  AlphaCode varchar(20),
+  GLAccountNumber numeric(18,0),
+  GLAccountName varchar(100),
+  ResPhone1 varchar(20),
+  ResPhone2 varchar(20),
+  OffPhone1 varchar(20),
+  OffPhone2 varchar(20),
+  CellPhone varchar(20),
+  ContactPhoneNo varchar(20),
+  CellNo1 varchar(20),
+  CellNo2 varchar(20),
+  CustCell varchar(20),
+  WorkingDate datetime,
+  EntryOpr int,
+  EntryTime datetime
+)
+GO

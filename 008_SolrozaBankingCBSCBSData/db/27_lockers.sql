@@ -371,3 +371,14 @@ CREATE TABLE LockerHistory (
   PRIMARY KEY (Auto)
 )
 GO
+-- A locker's rent due date moved (dLockerAccount).
+CREATE TABLE LockerDueDateUpdation (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  DueDate datetime,
+  EnteredBy int,
+  EntryDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO

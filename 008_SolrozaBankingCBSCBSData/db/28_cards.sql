@@ -623,3 +623,84 @@ CREATE TABLE IBTrnLog (
   Status smallint
 )
 GO
+-- Payees offered through internet banking, each with the GL head paid into: bill-pay companies, fee
+-- institutes, insurance companies, pilgrimage operators, third-party product companies and their
+-- schemes (dTrnIBPayments; statistics code tables of dStatistics).
+CREATE TABLE IBBillPayCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBFeesPayInstituteMaster (
+  Code smallint NOT NULL,
+  InstitutionName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBInsuranceCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBPilgrimMaster (
+  Code smallint NOT NULL,
+  PilgrimName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBTPPCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBTPPScheme (
+  CompanyCode smallint NOT NULL,
+  ProductCode varchar(20) NOT NULL,
+  ProductName varchar(100),
+  ProductType smallint,
+  UnitAmount money,
+  UnitCurrency varchar(10),
+  PeriodMonths int,
+  PRIMARY KEY (CompanyCode, ProductCode)
+)
+GO
+-- Internet-banking sessions open now (customers', administrators') and the log-ins behind them
+-- (dIBUserMaster lists the users logged in).
+CREATE TABLE IBLoginDetails (
+  UniqueId varchar(100) NOT NULL,
+  UserId varchar(50),
+  IpAddress varchar(50),
+  LogIn datetime,
+  LogOut datetime,
+  PRIMARY KEY (UniqueId)
+)
+GO
+CREATE TABLE IBCurrentSessions (
+  UniqueId varchar(100) NOT NULL,
+  UserId varchar(50),
+  PRIMARY KEY (UniqueId)
+)
+GO
+CREATE TABLE IBAdminCurrentSessions (
+  UniqueId varchar(100) NOT NULL,
+  AdminUserId varchar(50),
+  PRIMARY KEY (UniqueId)
+)
+GO
+-- Tax payees an internet-banking user has registered (dTaxLocation).
+CREATE TABLE IBTaxPayee (
+  Code int NOT NULL,
+  UserId varchar(50) NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  IsActive smallint,
+  Status smallint,
+  PRIMARY KEY (Code, UserId, AcNo)
+)
+GO

@@ -86,3 +86,11 @@ CREATE TABLE HistoryOfStatementByEmail (
   PRIMARY KEY (Auto)
 )
 GO
+-- Letters sent to an account holder and acknowledged (dAccountMaster).
+CREATE TABLE LetterAcknowledgment (
+  AcNo numeric(18,0),
+  ReceiveDate datetime,
+  Remarks varchar(200),
+  ReceiveOpr smallint
+)
+GO
