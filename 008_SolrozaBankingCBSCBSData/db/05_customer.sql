@@ -998,3 +998,18 @@ CREATE TABLE FPCustomerMapping (
   PRIMARY KEY (AutoId)
 )
 GO
+-- Migrated fingerprints deleted from a batch (dFPMigrationMain).
+CREATE TABLE FPDelLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BatchId int,
+  Operator int,
+  EntryTime datetime,
+  EntryNode int,
+  Supervisor int,
+  AuthoNode int,
+  AuthorisedDateTime datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -345,3 +345,49 @@ CREATE TABLE ICCSlipEntry (
   PRIMARY KEY (BatchId)
 )
 GO
+-- The inward clearing file's lines for the bank's sub-members, set apart for their own file
+-- (dInwardClearingFile: the same columns as InwardClearingFile, and the clearing type).
+CREATE TABLE InwardClearingFileSubMember (
+  Auto int NOT NULL,
+  ClgHouseId int,
+  FileData varchar(255),
+  ClgBankCityCd int,
+  ClgBankCd int,
+  ClgBrCd int,
+  OWNBrCityCd int,
+  OWNBankCd int,
+  OWNBrCd int,
+  ClgType int,
+  FLDATE datetime,
+  FLAMT money,
+  FLCHQNO int,
+  FLRBICD numeric(18,0),
+  FLTRNCD int,
+  FLACNO numeric(18,0),
+  FLBLK numeric(18,0),
+  AcNo numeric(18,0),
+  Status int,
+  Posted int,
+  MultipleAcNos varchar(255),
+  Remarks varchar(255),
+  BranchCode int,
+  Particulars varchar(255),
+  TerminalId int,
+  ChequeAlpha varchar(10),
+  EntryTime datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Signatures of inward-clearing cheques verified, with who verified them and where (dInwClgSignVerify).
+CREATE TABLE INWCLGSIGNVERIFY (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Opr int,
+  VerifyTime datetime,
+  VerifyNode int,
+  ClientIP varchar(50),
+  VerifyStatus smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

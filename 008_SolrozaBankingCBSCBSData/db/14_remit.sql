@@ -533,3 +533,31 @@ CREATE TABLE FileControlHistory (
   PRIMARY KEY (SrNo)
 )
 GO
+-- Payee names kept per branch for drafts and cheques (bInstrumentFavouring / dInstrumentFavouring).
+CREATE TABLE InstrumentFavouring (
+  Auto int NOT NULL,
+  BranchCode int,
+  InstrumentType int,
+  Favouring varchar(100),
+  TrnDate datetime,
+  Operator int,
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Receiving banks (BIC) and return types of foreign remittances, read for the RTGS charge
+-- patterns (dRTGSChargesPattern).
+CREATE TABLE FPayeeBank (
+  BICCode varchar(20) NOT NULL,
+  Name varchar(100),
+  Address varchar(200),
+  AuthoInd smallint,
+  PRIMARY KEY (BICCode)
+)
+GO
+CREATE TABLE FRReturnMaster (
+  RReturnCode varchar(10) NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (RReturnCode)
+)
+GO

@@ -268,3 +268,13 @@ CREATE TABLE IntNotApplyRec (
   IntAmount money
 )
 GO
+-- A deposit's interest payments laid out by date (bDepositMaster / dFDIntPaySchedule).
+CREATE TABLE FDIntPaySchedule (
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  SerialNo int NOT NULL,
+  IntPaymentDate datetime,
+  InterestAmount money,
+  PRIMARY KEY (Acno, DepositNumber, SerialNo)
+)
+GO

@@ -585,3 +585,111 @@ CREATE TABLE LoanAlert (
   CustomerNumber int
 )
 GO
+-- A government subsidy received on a loan (bLoanSubsidyTrn / dLoanSubsidyTrn).
+CREATE TABLE LoanSubsidyTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  Amount money,
+  ExpectedSubsidyAmount money,
+  SubsidyAcNo numeric(18,0),
+  NewNoOfInstalment int,
+  NewInstAmt money,
+  ScrollID int,
+  TDBatchNumber int,
+  RefDailyAutoNo int,
+  RefCashierAutoNo int,
+  RefClgAuto int,
+  RefClgTrnDate datetime,
+  PostingStatus smallint,
+  EntryDate datetime,
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  AuthoriseDate datetime,
+  AuthorisedNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- A murabaha (cost-plus sale) financing through its steps: advance, purchase, contract, each entered
+-- and passed (bLoanTrnMurabaha / dLoanTrnMurabaha).
+CREATE TABLE LoanTrnMurabaha (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  BranchCode int,
+  TrnDate datetime,
+  CurrencyCode varchar(10),
+  AdvPayGLAc numeric(18,0),
+  InsuranceGLAc numeric(18,0),
+  PayorderGL numeric(18,0),
+  AdvancePaymentAmt money,
+  InsuranceAmt money,
+  AdvParticulars varchar(200),
+  AdvOpr int,
+  AdvEntryNode smallint,
+  AdvSpr int,
+  AdvAuthoNode smallint,
+  AdvAuthorised smallint,
+  PurchaseAc numeric(18,0),
+  PurchaseAmt money,
+  PurchaseDate datetime,
+  pParticulars varchar(200),
+  pOpr int,
+  pEntryNode smallint,
+  pSpr int,
+  pAuthoNode smallint,
+  pAuthorised smallint,
+  CotractDate datetime,
+  ProfitRecvAc numeric(18,0),
+  SalesAc numeric(18,0),
+  SalesAmt money,
+  ProfitAmt money,
+  ProfitPLAcno numeric(18,0),
+  cParticulars varchar(200),
+  cOpr int,
+  cEntryNode smallint,
+  cSpr int,
+  cAuthoNode smallint,
+  cAuthorised smallint,
+  fParticulars varchar(200),
+  fOpr int,
+  fEntryNode smallint,
+  fSpr int,
+  fAuthoNode smallint,
+  fAuthorised smallint,
+  PaymentMode tinyint,
+  VendorCode int,
+  TrfAccount numeric(18,0),
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Loans against deposits: the rate over the deposit's rate per loan and deposit type
+-- (bLoanDepositPara / dLoanDepositPara).
+CREATE TABLE LoanDepositPara (
+  Auto smallint NOT NULL,
+  LoanAcType smallint,
+  DepositAcType smallint,
+  DeductionType smallint,
+  Rate decimal(9,4),
+  RatePattern smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The interest rebate on regularly paid loans: its rate and heads (bLoanRebatParameter; dLoanRebate reads it).
+CREATE TABLE LoanRebatePara (
+  Code int NOT NULL,
+  InstPaidDay int,
+  MinInst int,
+  CalculateOn int,
+  CalculateOnCloseAc int,
+  RebatePer decimal(9,4),
+  PayorderAc numeric(18,0),
+  RebatePLAcNo numeric(18,0),
+  RebateRecGLAcno numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO

@@ -704,3 +704,30 @@ CREATE TABLE IBTaxPayee (
   PRIMARY KEY (Code, UserId, AcNo)
 )
 GO
+-- A mobile-channel customer's saved payees (bGPRSFavourites / dGPRSFavourites).
+CREATE TABLE GPRSFavourites (
+  Code int NOT NULL,
+  CustId int,
+  FunctionId int,
+  CreditAcNo numeric(18,0),
+  RecBankCode varchar(20),
+  Particulars varchar(200),
+  EntryTime datetime,
+  PRIMARY KEY (Code)
+)
+GO
+-- Customers' enquiries sent by SMS, taken up by the branches of their city (dCashDepoScrollMst;
+-- clsReportHO lists them).
+CREATE TABLE GeneralEnquriyMessage (
+  Auto int IDENTITY(1,1) NOT NULL,
+  CustId int,
+  CityName varchar(50),
+  IsProcessed smallint,
+  ProcessDate datetime,
+  ProcessBy int,
+  ProcessTime datetime,
+  ProcessNode int,
+  ProcessRemarks varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO

@@ -138,3 +138,16 @@ CREATE TABLE CommemoRativeMst (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- The GL heads an insurance scheme's premiums go to at a branch and its nodal branch
+-- (bInsuranceAcMapping / dInsuranceAcMapping).
+CREATE TABLE InsuranceAcMapping (
+  Auto int NOT NULL,
+  BranchCode int,
+  InsScheme smallint,
+  InsGLAcno numeric(18,0),
+  InsNodalBrGLAcno numeric(18,0),
+  InsNodalLinkBrGLAcno numeric(18,0),
+  PRIMARY KEY (Auto)
+)
+GO

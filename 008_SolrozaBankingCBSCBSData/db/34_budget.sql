@@ -306,3 +306,58 @@ CREATE TABLE FridayDate (
   Amount money
 )
 GO
+
+-- The bank's own investments that the ALM statements spread over their buckets (dALM): deposits
+-- placed with correspondent banks, and securities bought, with their type and security masters.
+CREATE TABLE IB_CorrBankMaster (
+  TranId int NOT NULL,
+  BankCode varchar(20),
+  BankName varchar(100),
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_BankDeposit (
+  Docno int NOT NULL,
+  Series varchar(20),
+  FDReceiptNo varchar(20),
+  CorrBankTranId int,
+  Amount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  WithdrawalDate datetime,
+  Authoind smallint,
+  Status smallint,
+  PRIMARY KEY (Docno)
+)
+GO
+CREATE TABLE IB_SecTypeMaster (
+  TranId int NOT NULL,
+  TypeCode varchar(20),
+  TypeName varchar(100),
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_SecurityMaster (
+  SecurityCode int NOT NULL,
+  SecurityName varchar(100),
+  MaturityDate datetime,
+  PRIMARY KEY (SecurityCode)
+)
+GO
+CREATE TABLE IB_SecPurchase (
+  TranId int NOT NULL,
+  Docno int,
+  PurchaseDate datetime,
+  WithdrawalDate datetime,
+  Authoind smallint,
+  Status smallint,
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_SecPurchaseDet (
+  TranId int,
+  SecurityCode int,
+  SecType varchar(20),
+  BalAmt money
+)
+GO

@@ -94,3 +94,15 @@ CREATE TABLE LetterAcknowledgment (
   ReceiveOpr smallint
 )
 GO
+-- Remarks logged on an inspection's questions (bInspAuditLog / dInspAuditLog).
+CREATE TABLE InspAuditLog (
+  Auto int NOT NULL,
+  InspAuto int,
+  QuesCode smallint,
+  Remarks varchar(200),
+  EntryDate datetime,
+  EntryNode int,
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO
