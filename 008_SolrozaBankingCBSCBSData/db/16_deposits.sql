@@ -278,3 +278,12 @@ CREATE TABLE FDIntPaySchedule (
   PRIMARY KEY (Acno, DepositNumber, SerialNo)
 )
 GO
+-- Gifts due on a deposit scheme's deposits and when given (clsReport4 lists them).
+CREATE TABLE JPSGiftDetails (
+  Acno numeric(18,0),
+  DepositNo smallint,
+  GiftCalcDate datetime,
+  GiftGivenDate datetime,
+  Status smallint
+)
+GO

@@ -231,3 +231,24 @@ CREATE TABLE LotteryDataExtraction (
   EntryTime datetime
 )
 GO
+-- A closed loan's repayment record kept for the customer relationship (dAcClosing, by position).
+CREATE TABLE LoanCRMDetail (
+  Acno numeric(18,0),
+  CustomerNumber int,
+  BaseType smallint,
+  CustomerType smallint,
+  AcType smallint,
+  Name varchar(100),
+  ClosingDate datetime,
+  Principle money,
+  NumberOfInst int,
+  InstalmentAmount money,
+  LoanMaturityDate datetime,
+  Penal money,
+  CloseDelayDays int,
+  IrregularInstalment int,
+  InterestWaiver money,
+  ChargesWaiver money,
+  FirstInstDate datetime
+)
+GO
