@@ -209,20 +209,13 @@ INSERT INTO MenufunctionNames (Code, LangId, FunctionName, AlphaCode) VALUES
   (2, 'EN-US', 'USER MASTER', 'USR')
 GO
 
--- Short keys that open a screen or post to a GL head, and the keys each user has
+-- Short keys that open a screen, and the keys each user has
 -- (bHotkey / dHotKey, bHotkeyUser / dHotKeyUser).
 CREATE TABLE HotKey (
   HotKey varchar(20) NOT NULL,
   HotKeyID smallint,
-  Code int,
   Descr varchar(100),
   ModuleCode int,
-  BranchCode int,
-  GLAcNo numeric(18,0),
-  CurrencyCode varchar(5),
-  VaultType smallint,
-  VaultBaseType smallint,
-  Status smallint,
   PRIMARY KEY (HotKey)
 )
 GO

@@ -144,6 +144,7 @@ GO
 CREATE TABLE InterestCalcFreqPara (
   AcType smallint NOT NULL,
   CurrencyCode varchar(5) NOT NULL,
+  CrFreq smallint,
   DrFreq smallint,
   PRIMARY KEY (AcType, CurrencyCode)
 )

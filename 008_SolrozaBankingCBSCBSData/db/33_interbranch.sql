@@ -146,9 +146,6 @@ CREATE TABLE IBITDetails (
   Description varchar(100),
   Acno numeric(18,0),
   Type smallint,
-  SubTrCode smallint,
-  Operator int,
-  IsAuthorised smallint,
   Status smallint,
   PRIMARY KEY (Code)
 )
