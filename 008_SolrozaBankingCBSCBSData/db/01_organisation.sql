@@ -587,7 +587,8 @@ CREATE TABLE IMFCodeMaster (
 )
 GO
 -- More statistics code tables of the range (dStatistics): freezing indicators, investor types, KPI
--- factors, fund supporters, insurance companies (the insurance type master names one by CompCode).
+-- factors, fund supporters, insurance companies (bStatistics writes a company's Name and CompCode,
+-- the reports read its Descr by LangId).
 CREATE TABLE FreezingInd (
   Code smallint NOT NULL,
   LangId varchar(10) NOT NULL,
@@ -611,23 +612,26 @@ CREATE TABLE KPIFactorMst (
 GO
 CREATE TABLE FundSupporter (
   Code smallint NOT NULL,
+  LangId varchar(10),
   Descr varchar(100),
   PRIMARY KEY (Code)
 )
 GO
 CREATE TABLE InsuranceCompanyMaster (
   Code smallint NOT NULL,
-  LangId varchar(10) NOT NULL,
+  LangId varchar(10),
+  Descr varchar(100),
   Name varchar(100),
   CompCode smallint,
-  PRIMARY KEY (Code, LangId)
+  PRIMARY KEY (Code)
 )
 GO
 -- The guarantors of loans (a credit guarantee corporation and the like) with the GL head their
 -- claims go to (dLoanGuaranteeMast; LoanGuarantee.GuaranteedBy names one).
 CREATE TABLE LoanGuaranteeMast (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   Code smallint,
+  LangId varchar(10),
   Descr varchar(100),
   GLAccountNo numeric(18,0),
   PRIMARY KEY (Auto)

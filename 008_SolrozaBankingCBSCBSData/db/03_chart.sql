@@ -1272,7 +1272,7 @@ GO
 
 -- The bank's foreign-exchange policy (one row; bFxPolicyParameter / dFxPolicyParameter).
 CREATE TABLE FxPolicyParameter (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   FxPolicyType smallint,
   FXRevaluation smallint,
   AdjustCurrPurSales smallint,

@@ -321,7 +321,7 @@ CREATE TABLE LoanAdvRecovery (
 GO
 -- Guarantee cover of a loan (a credit guarantee scheme) and its claims (dLoanGuarantee).
 CREATE TABLE LoanGuarantee (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   AcNo numeric(18,0),
   TrnDate datetime,
   GuaranteedBy int,
@@ -388,6 +388,7 @@ GO
 -- instalment, each with its rate (bLoanRatePatternFixedFloat / dLoanRatePatternFixedFloat).
 CREATE TABLE LoanRatePatternFixedFloat (
   Code int NOT NULL,
+  Auto int,
   Description varchar(100),
   Month int,
   Upto1 int, Rate1 decimal(9,4),
@@ -406,7 +407,7 @@ CREATE TABLE LoanRatePatternFixedFloat (
 GO
 -- Charges on an overdue loan by instalments overdue, per account type (bLoanChargePattern / dLoanChargePattern).
 CREATE TABLE LoanChargePattern (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   SrNo int NOT NULL,
   AcType smallint NOT NULL,
   FromInst smallint,

@@ -202,7 +202,7 @@ GO
 
 -- Government challans and the heads each may be paid under (bGovtChallanMaster / dGovtChallanMaster).
 CREATE TABLE GovtChallanMaster (
-  ChallanNo smallint NOT NULL,
+  ChallanNo smallint IDENTITY(1,1) NOT NULL,
   ChallanDesc varchar(100),
   MinorHeadAllowed varchar(200),
   GovtHeadAllowed varchar(200),

@@ -96,7 +96,7 @@ CREATE TABLE LetterAcknowledgment (
 GO
 -- Remarks logged on an inspection's questions (bInspAuditLog / dInspAuditLog).
 CREATE TABLE InspAuditLog (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   InspAuto int,
   QuesCode smallint,
   Remarks varchar(200),
