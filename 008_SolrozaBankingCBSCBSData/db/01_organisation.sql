@@ -1011,3 +1011,95 @@ CREATE TABLE TrnPurpose (
   PRIMARY KEY (Code, LangID)
 )
 GO
+
+-- Statistics code tables of the range (bStatistics/dStatistics enter them; the customer, account
+-- code and credit-line screens pick from them): a code and its description per language.
+CREATE TABLE Industry (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Health (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE Location (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE LimitNature (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- IMF codes that GL heads are reported under (bIMFCode / dIMFCode; Accounts.IMFCode names one).
+CREATE TABLE IMFCodeMaster (
+  ID int NOT NULL,
+  Code varchar(20),
+  Descr varchar(100),
+  BRLF varchar(5),
+  LangId varchar(10),
+  PRIMARY KEY (ID)
+)
+GO
+-- More statistics code tables of the range (dStatistics): freezing indicators, investor types, KPI
+-- factors, fund supporters, insurance companies (bStatistics writes a company's Name and CompCode,
+-- the reports read its Descr by LangId).
+CREATE TABLE FreezingInd (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE InvestorType (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE KPIFactorMst (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+CREATE TABLE FundSupporter (
+  Code smallint NOT NULL,
+  LangId varchar(10),
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE InsuranceCompanyMaster (
+  Code smallint NOT NULL,
+  LangId varchar(10),
+  Descr varchar(100),
+  Name varchar(100),
+  CompCode smallint,
+  PRIMARY KEY (Code)
+)
+GO
+-- The guarantors of loans (a credit guarantee corporation and the like) with the GL head their
+-- claims go to (dLoanGuaranteeMast; LoanGuarantee.GuaranteedBy names one).
+CREATE TABLE LoanGuaranteeMast (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Code smallint,
+  LangId varchar(10),
+  Descr varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Auto)
+)
+GO

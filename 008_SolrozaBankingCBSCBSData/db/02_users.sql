@@ -466,3 +466,21 @@ CREATE TABLE SilentInterestWaiveHistory (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Short keys that open a screen, and the keys each user has
+-- (bHotkey / dHotKey, bHotkeyUser / dHotKeyUser).
+CREATE TABLE HotKey (
+  HotKey varchar(20) NOT NULL,
+  HotKeyID smallint,
+  Descr varchar(100),
+  ModuleCode int,
+  PRIMARY KEY (HotKey)
+)
+GO
+CREATE TABLE HotKeyUser (
+  UserID int NOT NULL,
+  HotKey varchar(20) NOT NULL,
+  ModuleCode int,
+  PRIMARY KEY (UserID, HotKey)
+)
+GO

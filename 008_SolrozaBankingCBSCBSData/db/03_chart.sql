@@ -1382,3 +1382,228 @@ CREATE TABLE TrnOtherCurrencyDetails (
   currencycode varchar(10)
 )
 GO
+
+-- GL heads mapped to the balance-sheet final groups (dGLHeadFinalMapping; the balance-sheet
+-- reports of clsReport3/clsReport5 read it by GLAcNo).
+CREATE TABLE GLHeadFinalMapping (
+  GLAcNo numeric(18,0) NOT NULL,
+  FinalGroupCode int,
+  SubGroupCode int,
+  GroupId int,
+  Status smallint,
+  PRIMARY KEY (GLAcNo)
+)
+GO
+
+-- GL/PL head groups of the printed statements and the heads mapped to them (bGLPLHeadMaster /
+-- dGLPLHeadMaster, dGLPLHeadMapping, dGLPL).
+CREATE TABLE GLPLHeadMaster (
+  Code int NOT NULL,
+  Descr varchar(100),
+  GLPL smallint,
+  LiabAsset smallint,
+  Schedule varchar(20),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE GLPLHeadMapping (
+  Acno numeric(18,0) NOT NULL,
+  HeadCode int,
+  Status smallint,
+  PRIMARY KEY (Acno)
+)
+GO
+-- A GL head's own passing limits per transaction kind (bGLPLPassingLevels / dGLPLPassingLevels).
+CREATE TABLE GLPLPassingLevels (
+  Acno numeric(18,0) NOT NULL,
+  Code int NOT NULL,
+  CurrencyCode varchar(5) NOT NULL,
+  DebitCash money,
+  DebitTransfer money,
+  DebitClearing money,
+  CreditCash money,
+  CreditTransfer money,
+  CreditClearing money,
+  IBDebitCash money,
+  IBDebitTransfer money,
+  IBDebitClearing money,
+  IBCreditCash money,
+  IBCreditTransfer money,
+  IBCreditClearing money,
+  PRIMARY KEY (Acno, Code, CurrencyCode)
+)
+GO
+
+-- The bank's foreign-exchange policy (one row; bFxPolicyParameter / dFxPolicyParameter).
+CREATE TABLE FxPolicyParameter (
+  Auto int IDENTITY(1,1) NOT NULL,
+  FxPolicyType smallint,
+  FXRevaluation smallint,
+  AdjustCurrPurSales smallint,
+  GenRealizedGainLossVoucher smallint,
+  GenUnRealizedGainLossVoucher smallint,
+  ProcessUnRealizedGainLoss smallint,
+  GLRevaluationApplicable int,
+  TrfFxPLInBaseCurrency smallint,
+  AdjBoxBalOnDaily smallint,
+  EntryDate datetime,
+  Operator int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Inter-bank borrowing and capital heads (one row; bInterBankBorrowing / dInterBankBorrowing).
+CREATE TABLE InterBankBorrowing (
+  BorrowingGLAcNo numeric(18,0) NOT NULL,
+  Tier1CapitalGLAcNo numeric(18,0),
+  Tier2CapitalGLAcNo numeric(18,0),
+  EntryTime datetime,
+  Node int,
+  Opr int,
+  PRIMARY KEY (BorrowingGLAcNo)
+)
+GO
+-- Exchange rates asked for a foreign-currency deal and approved (bRateApproval / dRateApproval;
+-- FReceiptPayment.RateChangeRefNo names one).
+CREATE TABLE FRateApproval (
+  AutoId int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  AcNo numeric(18,0),
+  PartyName varchar(100),
+  BeneficiaryCode int,
+  RecCurrency varchar(5),
+  PayCurrency varchar(5),
+  Amount money,
+  CurrRate decimal(18,6),
+  CurrBuyingRate decimal(18,6),
+  CurrSellingRate decimal(18,6),
+  SuggestRate decimal(18,6),
+  SuggestedBuyingRate decimal(18,6),
+  SuggestedSellingRate decimal(18,6),
+  ApprovRate decimal(18,6),
+  ApproveBuyingRate decimal(18,6),
+  ApproveSellingRate decimal(18,6),
+  PassportNo varchar(50),
+  PassIssueDate datetime,
+  PassExpDate datetime,
+  IssuePlace varchar(100),
+  NationalId varchar(50),
+  Email varchar(100),
+  Remarks varchar(200),
+  AuthRemarks varchar(200),
+  OprUserId int,
+  OprRunDate datetime,
+  TerminalId int,
+  SupUserId int,
+  SupRunDate datetime,
+  AuthoTerminalId int,
+  AuthoInd int,
+  Status int,
+  PRIMARY KEY (AutoId)
+)
+GO
+
+-- The day's automatic (FRI) transfer vouchers copied from DailyTransactions by position (bFriTrans);
+-- the token-marked ones are posted again on the next day by dNewDate, then the table is emptied.
+CREATE TABLE FriTransTrn (
+  Auto int,
+  TrnDate datetime,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Status tinyint,
+  Type smallint,
+  CrDr tinyint,
+  Amount money,
+  WorkingBalance money,
+  Particulars varchar(2000),
+  AcType smallint,
+  LedgerNumber smallint,
+  ChequeNumber int,
+  ChequeAlpha varchar(6),
+  ChequeDate datetime,
+  PassingIndicator tinyint,
+  LoanAdjIndicator smallint,
+  FriTransIndicator tinyint,
+  VoucherNumber int,
+  VoucherTakenFrom smallint,
+  VoucherType smallint,
+  ScrollID int,
+  TokenID varchar(40),
+  TDBatchNumber int,
+  CashierAuto int,
+  CashierOption tinyint,
+  AdviceFlag tinyint,
+  DenominationFlag tinyint,
+  SystemGenerated tinyint,
+  CorrectionInd smallint,
+  CorrectionTime datetime,
+  CorrectionOperator int,
+  CorrectionAuthoriser int,
+  CorrectionNode smallint,
+  ValueDate datetime,
+  PrintedInPassBook tinyint,
+  EntryTime datetime,
+  EntryNode smallint,
+  AuthorisationTime datetime,
+  AuthorisationNode smallint,
+  Operator int,
+  Supervisor int,
+  Authorised tinyint,
+  ChannelID smallint,
+  ChannelSubID smallint,
+  PrintAdvice tinyint,
+  PrintVoucher tinyint,
+  PrintReceipt tinyint,
+  PrintImmediate tinyint,
+  TransactionCode int,
+  RejectCode smallint,
+  ActualCharge money,
+  OffLineInd tinyint,
+  FundsTrf tinyint,
+  DeleteFlag tinyint,
+  CurrencyCode varchar(10),
+  CurrencyRate decimal(15,6),
+  CurrencyAmount money
+)
+GO
+-- The foreign-currency GL heads revalued for a period at the change in the currency's rate
+-- (dFriTrans.GLRevaluation, written by position; clsReport3 prints it).
+CREATE TABLE GLRevaluation (
+  PreviousStartDate datetime,
+  StartDate datetime,
+  EndDate datetime,
+  BranchCode int,
+  AcNo numeric(18,0),
+  OpeningBalance money,
+  ClosingBalance money,
+  CurrencyCode varchar(10),
+  OpeningRate decimal(15,6),
+  ClosingRate decimal(15,6),
+  ProfitLoss money
+)
+GO
+-- Each branch's foreign-currency positions at the day's cable rate (dFriTrans; clsReport5 prints them).
+CREATE TABLE ForexUnRealizedDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  CurrencyCode varchar(10),
+  BranchCode int,
+  PositionAcNo numeric(18,0),
+  Balance money,
+  CableRate decimal(15,6),
+  BalanceInBaseCurrency money,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Transfer rules of the automatic (FRI) transfers: from head, to head (bFriTransMaster / dFriTransMaster).
+CREATE TABLE FriTransMaster (
+  Auto int NOT NULL,
+  FromAcNo numeric(18,0),
+  ToAcNo numeric(18,0),
+  TransferIndicator varchar(10),
+  IsReverse smallint,
+  PRIMARY KEY (Auto)
+)
+GO

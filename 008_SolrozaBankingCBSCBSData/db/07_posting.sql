@@ -689,3 +689,12 @@ CREATE VIEW workingsummaryuser AS
   WHERE d.entrynode IS NOT NULL AND d.operator IS NOT NULL
   GROUP BY d.branchcode, d.operator, d.entrynode
 GO
+
+-- Accounts whose balances are applied as a group (bGroupBalanceAccounts / dGroupBalanceAccounts).
+CREATE TABLE GroupBalanceAccounts (
+  Acno numeric(18,0) NOT NULL,
+  BranchCode int,
+  ApplyBy varchar(20),
+  PRIMARY KEY (Acno)
+)
+GO

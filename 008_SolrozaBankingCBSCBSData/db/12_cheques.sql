@@ -289,3 +289,82 @@ CREATE TABLE VirtualChequeBook (
   status smallint
 )
 GO
+
+-- Loose cheque leaves asked for (queue) and issued (bLooseChequeBook / dLooseChequeBook,
+-- dLooseChequeQueue), and inward cheque stock reported lost (bChequeBookStockTrnBr / dLostInwardChqTrn).
+CREATE TABLE LooseChequeQueue (
+  Auto int NOT NULL,
+  BranchCode int,
+  Series varchar(20),
+  StartNo int,
+  Pages smallint,
+  NoOfBooks smallint,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthoriseDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LooseChequeBook (
+  Auto int NOT NULL,
+  BranchCode int,
+  Series varchar(20),
+  StartPage int,
+  Pages smallint,
+  IssueDate datetime,
+  IssueOperator int,
+  IssueSupervisor int,
+  RefDate datetime,
+  RefOperator int,
+  RefSupervisor int,
+  PaidInd varchar(50),
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LostInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  CustNo int,
+  CurrencyCode varchar(5),
+  Series varchar(20),
+  StartNo int,
+  Pages smallint,
+  NoOfBooks smallint,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  AuthoDate datetime,
+  HOInd smallint,
+  IsHOEntry smallint,
+  ReferStr varchar(100),
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Cheque book stock received at head office for a branch (bHoInwardChqTrn / dHOInwardChqTrn).
+CREATE TABLE HOInwardChqTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  CurrencyCode varchar(10),
+  ChequeType int,
+  Series varchar(20),
+  StartNo int,
+  Pages smallint,
+  NoOfBooks int,
+  LastIssuedStartNo int,
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  AuthoDate datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

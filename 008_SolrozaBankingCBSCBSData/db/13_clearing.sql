@@ -488,3 +488,107 @@ CREATE TABLE SubMemberBanks (
   PRIMARY KEY (MemberNumber)
 )
 GO
+
+-- Inward cheques with their images, taken from the clearing house file and exported back
+-- (dIWChqDetails, dIWChqImage).
+CREATE TABLE IWChqDetails (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  ChqNo int,
+  ChqDate datetime,
+  Amount money,
+  BankCode int,
+  CityCode int,
+  BrCode varchar(20),
+  BrAlphaCode varchar(20),
+  BCBCode varchar(20),
+  BookingBCBCode varchar(20),
+  RBIClgCode int,
+  FrontImgFileName varchar(200),
+  FrontImgSize int,
+  FrontImgDate datetime,
+  ImportedBy int,
+  ImportedDate datetime,
+  ImportedByRBI smallint,
+  ImportedDateRBI datetime,
+  Exported smallint,
+  ExportBy int,
+  ExportDate datetime,
+  ExportedToRBI smallint,
+  ExportToRBIBy int,
+  ExportToRBIDate datetime,
+  Varified smallint,
+  Returned smallint,
+  ReturnDate datetime,
+  ReturnReason int,
+  ReturnReasonDesc varchar(200),
+  Opr int,
+  Spr int,
+  AuthoDate datetime,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO
+-- Inward collection (ICC) batches: the slip's totals against which the cheques are entered (dICC).
+CREATE TABLE ICCSlipEntry (
+  BatchId int NOT NULL,
+  BranchCode int,
+  SlipAmount money,
+  TotalCheques int,
+  BankCode int,
+  ICCType smallint,
+  OwnBranch int,
+  SendingBank int,
+  Status smallint,
+  PRIMARY KEY (BatchId)
+)
+GO
+-- The inward clearing file's lines for the bank's sub-members, set apart for their own file
+-- (dInwardClearingFile: the same columns as InwardClearingFile, and the clearing type).
+CREATE TABLE InwardClearingFileSubMember (
+  Auto int NOT NULL,
+  ClgHouseId int,
+  FileData varchar(255),
+  ClgBankCityCd int,
+  ClgBankCd int,
+  ClgBrCd int,
+  OWNBrCityCd int,
+  OWNBankCd int,
+  OWNBrCd int,
+  ClgType int,
+  FLDATE datetime,
+  FLAMT money,
+  FLCHQNO int,
+  FLRBICD numeric(18,0),
+  FLTRNCD int,
+  FLACNO numeric(18,0),
+  FLBLK numeric(18,0),
+  AcNo numeric(18,0),
+  Status int,
+  Posted int,
+  MultipleAcNos varchar(255),
+  Remarks varchar(255),
+  BranchCode int,
+  Particulars varchar(255),
+  TerminalId int,
+  ChequeAlpha varchar(10),
+  EntryTime datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Signatures of inward-clearing cheques verified, with who verified them and where (dInwClgSignVerify).
+CREATE TABLE INWCLGSIGNVERIFY (
+  BranchCode int NOT NULL,
+  TrnDate datetime NOT NULL,
+  Auto int NOT NULL,
+  Opr int,
+  VerifyTime datetime,
+  VerifyNode int,
+  ClientIP varchar(50),
+  VerifyStatus smallint,
+  PRIMARY KEY (BranchCode, TrnDate, Auto)
+)
+GO

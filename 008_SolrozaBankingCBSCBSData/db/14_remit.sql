@@ -731,3 +731,94 @@ CREATE TABLE TCBeneficiarySignatures (
   PRIMARY KEY (AutoNo)
 )
 GO
+
+-- Corrections of a remittance's favouring or constituent branch (bHistoryOfRemitCorr / dHistoryOfRemitCorr).
+CREATE TABLE HistoryOfRemitCorr (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  Acno numeric(18,0),
+  SubTrCode varchar(20),
+  InstAlpha varchar(20),
+  InstNo int,
+  POTrnAuto int,
+  TrnRemDetAuto int,
+  OldFavouring varchar(100),
+  NewFavouring varchar(100),
+  OldRemConstituentBranchCode int,
+  NewRemConstituentBranchCode int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryOpr int,
+  AuthoDate datetime,
+  AuthoNode int,
+  AuthoOpr int,
+  Authorised int,
+  Status int,
+  PRIMARY KEY (AutoNo)
+)
+GO
+-- Checks run on a file uploaded for processing (ECS/RTGS and other imports), per process type, and
+-- each file's result (dFileUploadValidationControl).
+CREATE TABLE FileCheckingParameter (
+  ProcessType int NOT NULL,
+  FileAccessChecking smallint,
+  VirusChecking smallint,
+  ExtensionChecking smallint,
+  SizeChecking smallint,
+  DuplicateChecking smallint,
+  ArchivePath varchar(200),
+  PRIMARY KEY (ProcessType)
+)
+GO
+CREATE TABLE FileControlHistory (
+  SrNo int IDENTITY(1,1) NOT NULL,
+  UploadDate datetime,
+  FileName varchar(200),
+  FileHash varchar(100),
+  ProcessType int,
+  IsFileAccessChecking smallint,
+  IsVirusInfected smallint,
+  IsDeleted smallint,
+  IsExtensionCheckingFailed smallint,
+  IsDuplicate smallint,
+  IsSizeCheckingFailed smallint,
+  IsProcessed smallint,
+  ArchivalPath varchar(200),
+  PassingLevel int,
+  UserId int,
+  IpAddress varchar(50),
+  Status int,
+  AppServerName varchar(100),
+  RefNo varchar(50),
+  PRIMARY KEY (SrNo)
+)
+GO
+-- Payee names kept per branch for drafts and cheques (bInstrumentFavouring / dInstrumentFavouring).
+CREATE TABLE InstrumentFavouring (
+  Auto int NOT NULL,
+  BranchCode int,
+  InstrumentType int,
+  Favouring varchar(100),
+  TrnDate datetime,
+  Operator int,
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Receiving banks (BIC) and return types of foreign remittances, read for the RTGS charge
+-- patterns (dRTGSChargesPattern).
+CREATE TABLE FPayeeBank (
+  BICCode varchar(20) NOT NULL,
+  Name varchar(100),
+  Address varchar(200),
+  AuthoInd smallint,
+  PRIMARY KEY (BICCode)
+)
+GO
+CREATE TABLE FRReturnMaster (
+  RReturnCode varchar(10) NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (RReturnCode)
+)
+GO

@@ -252,3 +252,180 @@ CREATE TABLE TrnFixedDeposit (
 )
 GO
 
+
+-- Flexi (FLDSIQ) deposit rate patterns per type and period (bFLDSIQPattern through dFLDSIQRatePattern).
+CREATE TABLE FLDSIQRatePattern (
+  FLDSIQType smallint NOT NULL,
+  FLDSIQBaseType smallint,
+  StartingDate datetime NOT NULL,
+  EndingDate datetime,
+  FLDSIQRate decimal(9,4),
+  Operator int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (FLDSIQType, StartingDate)
+)
+GO
+-- Deposit rate patterns (a statistics code table: dStatistics, the deposit screens pick a pattern
+-- by Applicable, SeniorCitizen and Staff).
+CREATE TABLE FDRatePattern (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  Applicable smallint,
+  SeniorCitizen smallint,
+  Staff smallint,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Deposit receipt series sent to a branch and received there (bFDBranchStock / dFDBranchStock).
+CREATE TABLE FDBranchStock (
+  Auto int NOT NULL,
+  FDAuto int,
+  BranchCode int,
+  SchemeCode int,
+  SchemeAlpha varchar(20),
+  Series varchar(20),
+  StartingNo int,
+  EndingNo int,
+  LastReceiptNumber bigint,
+  SeriesOver smallint,
+  DispatchEntryDate datetime,
+  DispatchAuthoDate datetime,
+  DispatchOpr int,
+  DispatchSpr int,
+  DispatchAuthorised smallint,
+  ReceivedEntryDate datetime,
+  ReceivedAuthoDate datetime,
+  ReceivedOpr int,
+  ReceivedSpr int,
+  ReceivedAuthorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Deposit receipts to be printed again (bFDReprint / dFDReprint).
+CREATE TABLE FDReprint (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  DepositNo smallint,
+  OldReceiptAlpha varchar(20),
+  OldReceiptNo varchar(20),
+  NewReceiptAlpha varchar(20),
+  NewReceiptNo varchar(20),
+  PrintDate datetime,
+  ReprintCode smallint,
+  Remark varchar(200),
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  Status smallint,
+  ReprintFromModule smallint,
+  PrintFromNode int,
+  DupReceiptChgPattern int,
+  DupReceiptCharges money,
+  DupReceiptChgMode smallint,
+  DupReceiptChgAcNo numeric(18,0),
+  CashierAuto int,
+  TransactionCode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Reasons a deposit receipt is printed again (dFDReprintReason).
+CREATE TABLE FDReprintReason (
+  FDPrintCode smallint NOT NULL,
+  FDPrintReason varchar(100),
+  Auto int,
+  Operator int,
+  Supervisor int,
+  IsAuthorised tinyint,
+  Status smallint,
+  PRIMARY KEY (FDPrintCode)
+)
+GO
+-- Overdraft against deposits: the terms per account type (bTDODCControl / dTDODCCOntrol).
+CREATE TABLE FDODControl (
+  AcType int NOT NULL,
+  CurrencyCode varchar(5),
+  BaseType smallint,
+  Margin decimal(9,4),
+  MinMargin decimal(9,4),
+  MaxMargin decimal(9,4),
+  BaseIntRate decimal(9,4),
+  MinIntRate decimal(9,4),
+  MaxIntRate decimal(9,4),
+  PrematureIntRate smallint,
+  InstType int,
+  NoOfInstallments int,
+  NextInstAfterMonths int,
+  InstDateAsMatDate smallint,
+  FinalAdjustment int,
+  ODOnOtherFD smallint,
+  ODOnGovtSecurity smallint,
+  PRIMARY KEY (AcType)
+)
+GO
+-- Interest projected over a deposit's periods with the TDS on it (dTDSRatePattern, bFDInterest).
+CREATE TABLE InterestProjection (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  FromDate datetime NOT NULL,
+  ToDate datetime,
+  StartingDate datetime,
+  EndingDate datetime,
+  EffectiveDate datetime,
+  CreateDate datetime,
+  ClearDate datetime,
+  InterestRate decimal(9,4),
+  MinRate decimal(9,4),
+  MaxRate decimal(9,4),
+  Interest money,
+  DueInterest money,
+  TDSNo smallint,
+  TDSRate decimal(9,4),
+  TDSAmount money,
+  Remarks varchar(200),
+  CorrectionDate datetime,
+  CorrectionOperator int,
+  CorrectionSupervisor int,
+  CorrectionRemark varchar(200),
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Acno, DepositNumber, FromDate)
+)
+GO
+-- Deposit interest the day begin did not apply, with the reason (bFDInterest, by position; clsReport4 prints it).
+CREATE TABLE IntNotApplyRec (
+  IntApplyDate datetime,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  Amount money,
+  Rate decimal(9,4),
+  Reason smallint,
+  ReasonDescr varchar(200),
+  IntFromDate datetime,
+  IntToDate datetime,
+  IntAmount money
+)
+GO
+-- A deposit's interest payments laid out by date (bDepositMaster / dFDIntPaySchedule).
+CREATE TABLE FDIntPaySchedule (
+  Acno numeric(18,0) NOT NULL,
+  DepositNumber smallint NOT NULL,
+  SerialNo int NOT NULL,
+  IntPaymentDate datetime,
+  InterestAmount money,
+  PRIMARY KEY (Acno, DepositNumber, SerialNo)
+)
+GO
+-- Gifts due on a deposit scheme's deposits and when given (clsReport4 lists them).
+CREATE TABLE JPSGiftDetails (
+  Acno numeric(18,0),
+  DepositNo smallint,
+  GiftCalcDate datetime,
+  GiftGivenDate datetime,
+  Status smallint
+)
+GO

@@ -175,3 +175,210 @@ CREATE TABLE TODEntryParameter (
   PRIMARY KEY (AutoNo)
 )
 GO
+
+-- Day-by-day interest worked out for an account (dIntCalc copies the calculation's rows here;
+-- the interest advices and certificates read them back).
+CREATE TABLE InterestCalcHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  UserInputStDate datetime,
+  UserInputEndDate datetime,
+  IntFromDate datetime,
+  IntToDate datetime,
+  CrPattern smallint,
+  ProductDate datetime,
+  MonthID smallint,
+  DrawingPower money,
+  CrProduct money,
+  CrRate decimal(9,4),
+  CrInterestAmt money,
+  DrProduct money,
+  DrRate decimal(9,4),
+  DrInterestAmt money,
+  AgClgProduct money,
+  AgClgRate decimal(9,4),
+  AgClgInterestAmt money,
+  PnlProduct money,
+  PnlRate decimal(9,4),
+  PnlInterestAmt money,
+  IntCalcDate datetime,
+  IntApplyDate datetime,
+  ReportDesc varchar(100),
+  InterestIndCr smallint,
+  InterestIndDr smallint,
+  InterestIndPenal smallint,
+  DrProdDays int,
+  AgClgProdDays int,
+  PenalProdDays int,
+  DrBalance money,
+  TaxOnCrInt money,
+  PerquisiteIntRate decimal(9,4),
+  PerquisiteInterest money,
+  MinDebitInt money,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- An account's interest rate locked and unlocked (bLockUnLockInterestRate / dLockUnLockInterestRate).
+CREATE TABLE LockUnLockInterestRate (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  LockDate datetime,
+  LockOperator int,
+  LockSupervisor int,
+  UnLockDate datetime,
+  UnLockOperator int,
+  UnLockSupervisor int,
+  Remarks varchar(200),
+  Authorised int,
+  Status int,
+  PRIMARY KEY (Auto)
+)
+GO
+
+-- Late-payment interest worked out on an account (bLateIntLog / dLateIntLog).
+CREATE TABLE LateIntLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  InstallmentNo int,
+  InstDate datetime,
+  PrincipleDue money,
+  InterestDue money,
+  LateDays int,
+  IntRate decimal(9,4),
+  LateInt money,
+  PenalInt money,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- An account's default rate and the rate set over it (dIntRateMasterDefault).
+CREATE TABLE IntRateMasterDefault (
+  Acno numeric(18,0) NOT NULL,
+  RateType smallint NOT NULL,
+  DefRate decimal(9,4),
+  NewRate decimal(9,4),
+  PRIMARY KEY (Acno, RateType)
+)
+GO
+-- Rate pick-up by customer category and by limit slab (dIntRatePickCategory, dIntRatePickLmtSlab;
+-- dIntRatePickSlab joins them).
+CREATE TABLE IntRatePickCategory (
+  PKCategory varchar(20) NOT NULL,
+  FKCode varchar(20),
+  Age varchar(20),
+  Sex varchar(10),
+  Staff varchar(10),
+  Grade varchar(20),
+  EffFromDate datetime,
+  EffToDate datetime,
+  PRIMARY KEY (PKCategory)
+)
+GO
+CREATE TABLE IntRatePickLmtSlab (
+  PKLmtSlab varchar(20) NOT NULL,
+  FKSlab varchar(20),
+  Auto int,
+  SlabFrom money,
+  SlabTo money,
+  DefaultPLRPattern smallint,
+  PRIMARY KEY (PKLmtSlab)
+)
+GO
+-- The debit-interest calculation frequency of an account type (dInterestCalFreqPara).
+CREATE TABLE InterestCalcFreqPara (
+  AcType smallint NOT NULL,
+  CurrencyCode varchar(5) NOT NULL,
+  CrFreq smallint,
+  DrFreq smallint,
+  PRIMARY KEY (AcType, CurrencyCode)
+)
+GO
+-- Interest due on an advance but taken up after the application date (bIntApply.sPostDataForFwdInt).
+CREATE TABLE ForwardInt (
+  Acno numeric(18,0),
+  IntApplyDate datetime,
+  IntNature smallint,
+  Amount money,
+  EffDate datetime
+)
+GO
+-- The day-by-day interest rows moved out of InterestCalcHistory once applied (dIntCalc, by position).
+CREATE TABLE InterestCalcHistoryLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  UserInputStDate datetime,
+  UserInputEndDate datetime,
+  IntFromDate datetime,
+  IntToDate datetime,
+  CrPattern smallint,
+  ProductDate datetime,
+  MonthID smallint,
+  DrawingPower money,
+  CrProduct money,
+  CrRate decimal(9,4),
+  CrInterestAmt money,
+  DrProduct money,
+  DrRate decimal(9,4),
+  DrInterestAmt money,
+  AgClgProduct money,
+  AgClgRate decimal(9,4),
+  AgClgInterestAmt money,
+  PnlProduct money,
+  PnlRate decimal(9,4),
+  PnlInterestAmt money,
+  IntCalcDate datetime,
+  IntApplyDate datetime,
+  ReportDesc varchar(100),
+  InterestIndCr smallint,
+  InterestIndDr smallint,
+  InterestIndPenal smallint,
+  DrProdDays int,
+  AgClgProdDays int,
+  PenalProdDays int,
+  DrBalance money,
+  TaxOnCrInt money,
+  PerquisiteIntRate decimal(9,4),
+  PerquisiteInterest money,
+  MinDebitInt money,
+  PRIMARY KEY (Auto)
+)
+GO
+-- What an interest application applied, per branch, account type and currency (dIntCalc).
+CREATE TABLE IntApplyAcknowledgement (
+  AutoNo int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcType int,
+  CurrencyCode varchar(10),
+  ApplyDate datetime,
+  IsCrInt smallint,
+  IsDrInt smallint,
+  IsAgClgInt smallint,
+  IsPenalInt smallint,
+  IsIntInd7 smallint,
+  IsAccumtInt smallint,
+  NoOfAc int,
+  NormalDrInt money,
+  NormalCrInt money,
+  NormalAgClgInt money,
+  NormalPenalInt money,
+  TaxOnCrInt money,
+  IntInd7 money,
+  PenalIntInd7 money,
+  NPAIntInd7 money,
+  AccumDrIntProv money,
+  TaxOnDrInt money,
+  AccumCrIntProv money,
+  TDBatchNo int,
+  EntryOpr int,
+  EntryDate datetime,
+  EntryNode int,
+  EntryTime datetime,
+  IntAppFrom smallint,
+  SingleIntAppBranch int,
+  AcNo numeric(18,0),
+  PRIMARY KEY (AutoNo)
+)
+GO

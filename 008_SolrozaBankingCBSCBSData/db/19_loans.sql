@@ -561,3 +561,427 @@ CREATE TABLE TrnLoanMurabaha (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Interest rebate worked out on a regularly paid loan (dLoanRebate; bLoanRebate passes it and
+-- bAcTypeTransfer repoints it).
+CREATE TABLE LoanRebate (
+  BranchCode int NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  CalcDate datetime NOT NULL,
+  IntApplyDate datetime,
+  Amount money,
+  AmountRec money,
+  LastDtRec datetime,
+  InstalmentDate datetime,
+  PaymentDate datetime,
+  InstRegular smallint,
+  InterestPaidRegular money,
+  RebatePer decimal(9,4),
+  PRIMARY KEY (AcNo, BranchCode, CalcDate)
+)
+GO
+-- Recoveries of a loan's advance (bAcTypeTransfer / dLoanAdvRecovery).
+CREATE TABLE LoanAdvRecovery (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  TrnDate datetime,
+  AdjustmentType smallint,
+  Amount money,
+  Charges money,
+  SysCalcCharges money,
+  ChargesCommPattern int,
+  ChargesCommSubPattern int,
+  STChargesVoucherInfo varchar(200),
+  NewInstAmt money,
+  NewNoOfInstalment int,
+  ScrollID int,
+  TDBatchNumber int,
+  RefDailyAutoNo int,
+  RefCashierAutoNo int,
+  EntryDate datetime,
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  AuthoriseDate datetime,
+  AuthorisedNode int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Guarantee cover of a loan (a credit guarantee scheme) and its claims (dLoanGuarantee).
+CREATE TABLE LoanGuarantee (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  GuaranteedBy int,
+  GuaranteeAmount money,
+  BankCode smallint,
+  CBCode int,
+  CBrCode int,
+  ClaimAmount money,
+  ClaimDate datetime,
+  ClaimRemarks varchar(200),
+  MarkBy int,
+  MarkDate datetime,
+  MarkNode int,
+  MarkStatus smallint,
+  DailyAuto int,
+  TDBatchNumber int,
+  EntryNode int,
+  Opr int,
+  Spr int,
+  AuthoNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Loans whose recovery notice stops withdrawals (dNewDate marks the loan and its service-charge
+-- account at day begin and restores their statuses when unmarked).
+CREATE TABLE LoanCollectionWithdrawalStop (
+  LoanAcNo numeric(18,0),
+  DrServiceChgAcno numeric(18,0),
+  MarkDate datetime,
+  UnMarkDate datetime,
+  Notice1RerNo int,
+  LoanAcStatus smallint,
+  DrAcStatus smallint
+)
+GO
+-- Loan term codes of the account types (AccountType.LoanTerm; a statistics code table).
+CREATE TABLE LoanTerm (
+  Code smallint NOT NULL,
+  LangId varchar(10) NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code, LangId)
+)
+GO
+-- Charges raised on an overdue loan for a period (bLoanODChargesHistory / dLoanODChargesHistory).
+CREATE TABLE LoanODChargesHistory (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  FromDate datetime,
+  ToDate datetime,
+  LastApplyDate datetime,
+  DueInstalment int,
+  NetDue money,
+  Percentage decimal(9,4),
+  Charges money,
+  Operator int,
+  Supervisor int,
+  EntryNode int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Fixed-then-floating rate patterns of loans: up to ten periods in months from the first
+-- instalment, each with its rate (bLoanRatePatternFixedFloat / dLoanRatePatternFixedFloat).
+CREATE TABLE LoanRatePatternFixedFloat (
+  Code int NOT NULL,
+  Auto int,
+  Description varchar(100),
+  Month int,
+  Upto1 int, Rate1 decimal(9,4),
+  Upto2 int, Rate2 decimal(9,4),
+  Upto3 int, Rate3 decimal(9,4),
+  Upto4 int, Rate4 decimal(9,4),
+  Upto5 int, Rate5 decimal(9,4),
+  Upto6 int, Rate6 decimal(9,4),
+  Upto7 int, Rate7 decimal(9,4),
+  Upto8 int, Rate8 decimal(9,4),
+  Upto9 int, Rate9 decimal(9,4),
+  Upto10 int, Rate10 decimal(9,4),
+  Status smallint,
+  PRIMARY KEY (Code)
+)
+GO
+-- Charges on an overdue loan by instalments overdue, per account type (bLoanChargePattern / dLoanChargePattern).
+CREATE TABLE LoanChargePattern (
+  Auto int IDENTITY(1,1) NOT NULL,
+  SrNo int NOT NULL,
+  AcType smallint NOT NULL,
+  FromInst smallint,
+  ToInst smallint,
+  Percentage decimal(9,4),
+  PRIMARY KEY (AcType, SrNo)
+)
+GO
+-- A correction of a loan's details and repayment schedule held until a second user passes it:
+-- copies of the LoanDetails and LoanRepaymentsSchedule rows under a correction batch (dLoanDetails).
+CREATE TABLE LoanDetailsAuthQueue (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  InstalmentAmount money,
+  Principle money,
+  DuePrinciple money,
+  DueInterest money,
+  DueCharges money,
+  RecPrinciple money,
+  RecInterest money,
+  RecCharges money,
+  OverDue1 money,
+  OverDue2 money,
+  OverDue3 money,
+  Overdue4 money,
+  Overdue5 money,
+  FirstInstDate datetime,
+  NextInstDate datetime,
+  LastDisbDate datetime,
+  NumberOfInst int,
+  DueInstalment int,
+  PaidInstalment int,
+  InstFrequency smallint,
+  InstallmentType smallint,
+  DueSilentInterest money,
+  RecSilentInterest money,
+  DueSilentPenal money,
+  DueSilentCharges money,
+  DuePenal money,
+  RecPenal money,
+  LoanMaturityDate datetime,
+  LoanRepPattern varchar(50),
+  ShadowPrinciple money,
+  ShadowInterest money,
+  ShadowPenal money,
+  ShadowCharges money,
+  LoanType smallint,
+  gracePeriodReq bit,
+  GracePeriod int,
+  SlabReq bit,
+  Inst1 int,
+  Inst2 int,
+  Inst3 int,
+  Inst4 int,
+  Inst5 int,
+  InstAmt1 money,
+  InstAmt2 money,
+  InstAmt3 money,
+  InstAmt4 money,
+  InstAmt5 money,
+  LateIntDue money,
+  LateIntRec money,
+  SubsidyAmount money,
+  InitialPayment money,
+  TerminalValue money,
+  AMSAllotementNo varchar(50),
+  AMSStatus smallint,
+  OwnedBy smallint,
+  ServiceChgPer decimal(9,4),
+  ProcessingChgPattern int,
+  ProcessingCharges money,
+  ModeofProcessChg smallint,
+  processingChgAcNo numeric(18,0),
+  IntFreq smallint,
+  IntRevers tinyint,
+  LoanDepCode smallint,
+  DepAmount money,
+  isConsortium bit,
+  TotalLoanAmt money,
+  RespStatus smallint,
+  BalloonPercAmt smallint,
+  BalloonValue money,
+  NoOfBalloonPayments int,
+  UnEarnedProfitRebat money,
+  BankProfitShare money,
+  CustomerProfitShare money,
+  ProfitCollectionFreq smallint,
+  ConsortiumRefAcNo numeric(18,0),
+  LastPenalCalcDate datetime,
+  CorrBatchId int NOT NULL,
+  CorrOpr int,
+  CorrSpr int,
+  CorrNode int,
+  CorrDate datetime,
+  CorrTime datetime,
+  CorrAuthOpr int,
+  CorrAuthNode int,
+  CorrAuthDate datetime,
+  CorrAuthTime datetime,
+  CorrAuthorised smallint,
+  CorrStatus smallint,
+  PRIMARY KEY (CorrBatchId, Acno)
+)
+GO
+CREATE TABLE LoanRepaySchAuthQueue (
+  BranchCode int,
+  AcNo numeric(18,0) NOT NULL,
+  SerialNo int NOT NULL,
+  InstalmentDate datetime,
+  Amount money,
+  BalancePrincipal money,
+  OverdueOnDueDate money,
+  PaymentDate datetime,
+  InstalmentType smallint,
+  ActiveIndicator smallint,
+  Operator int,
+  Interest money,
+  CreditAmount money,
+  Status smallint,
+  RepaySchdNo smallint,
+  PrincipleBreakUp money,
+  IntAppAmt money,
+  InterestRecv money,
+  PrincipleRecv money,
+  CorrBatchId int NOT NULL,
+  CorrOpr int,
+  CorrSpr int,
+  CorrNode int,
+  CorrDate datetime,
+  CorrTime datetime,
+  CorrAuthOpr int,
+  CorrAuthNode int,
+  CorrAuthDate datetime,
+  CorrAuthTime datetime,
+  CorrAuthorised smallint,
+  CorrStatus smallint,
+  PRIMARY KEY (CorrBatchId, AcNo, SerialNo)
+)
+GO
+-- Life insurance taken against loans, per customer (dLoanInsurance; ClsReport2 sums it).
+CREATE TABLE LoanInsurance (
+  Auto int NOT NULL,
+  CustNo int,
+  InsuranceAmount money,
+  RenewalDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Loans marked for closing at day end (dLoanDetails), loans whose insurance is to be cancelled for
+-- overdues (dNewDate), and instalment-change alerts sent to borrowers (dIntRateMaster).
+CREATE TABLE LoanClosingTrn (
+  Acno numeric(18,0),
+  BranchCode int,
+  TrnDate datetime,
+  Type smallint,
+  Status smallint
+)
+GO
+CREATE TABLE InsuranceCancelList (
+  Acno numeric(18,0),
+  TrnDate datetime,
+  Balance money,
+  OverdueAmt money,
+  DueDate datetime,
+  DueInst int,
+  AssignFor smallint,
+  Status smallint
+)
+GO
+CREATE TABLE LoanAlert (
+  Acno numeric(18,0),
+  AlertDate datetime,
+  DepositNumber int,
+  Amount money,
+  Message varchar(500),
+  CustomerNumber int
+)
+GO
+-- A government subsidy received on a loan (bLoanSubsidyTrn / dLoanSubsidyTrn).
+CREATE TABLE LoanSubsidyTrn (
+  Auto int NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  TrnDate datetime,
+  Amount money,
+  ExpectedSubsidyAmount money,
+  SubsidyAcNo numeric(18,0),
+  NewNoOfInstalment int,
+  NewInstAmt money,
+  ScrollID int,
+  TDBatchNumber int,
+  RefDailyAutoNo int,
+  RefCashierAutoNo int,
+  RefClgAuto int,
+  RefClgTrnDate datetime,
+  PostingStatus smallint,
+  EntryDate datetime,
+  EntryNode int,
+  Operator int,
+  Supervisor int,
+  AuthoriseDate datetime,
+  AuthorisedNode int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- A murabaha (cost-plus sale) financing through its steps: advance, purchase, contract, each entered
+-- and passed (bLoanTrnMurabaha / dLoanTrnMurabaha).
+CREATE TABLE LoanTrnMurabaha (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  BranchCode int,
+  TrnDate datetime,
+  CurrencyCode varchar(10),
+  AdvPayGLAc numeric(18,0),
+  InsuranceGLAc numeric(18,0),
+  PayorderGL numeric(18,0),
+  AdvancePaymentAmt money,
+  InsuranceAmt money,
+  AdvParticulars varchar(200),
+  AdvOpr int,
+  AdvEntryNode smallint,
+  AdvSpr int,
+  AdvAuthoNode smallint,
+  AdvAuthorised smallint,
+  PurchaseAc numeric(18,0),
+  PurchaseAmt money,
+  PurchaseDate datetime,
+  pParticulars varchar(200),
+  pOpr int,
+  pEntryNode smallint,
+  pSpr int,
+  pAuthoNode smallint,
+  pAuthorised smallint,
+  CotractDate datetime,
+  ProfitRecvAc numeric(18,0),
+  SalesAc numeric(18,0),
+  SalesAmt money,
+  ProfitAmt money,
+  ProfitPLAcno numeric(18,0),
+  cParticulars varchar(200),
+  cOpr int,
+  cEntryNode smallint,
+  cSpr int,
+  cAuthoNode smallint,
+  cAuthorised smallint,
+  fParticulars varchar(200),
+  fOpr int,
+  fEntryNode smallint,
+  fSpr int,
+  fAuthoNode smallint,
+  fAuthorised smallint,
+  PaymentMode tinyint,
+  VendorCode int,
+  TrfAccount numeric(18,0),
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Loans against deposits: the rate over the deposit's rate per loan and deposit type
+-- (bLoanDepositPara / dLoanDepositPara).
+CREATE TABLE LoanDepositPara (
+  Auto smallint NOT NULL,
+  LoanAcType smallint,
+  DepositAcType smallint,
+  DeductionType smallint,
+  Rate decimal(9,4),
+  RatePattern smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The interest rebate on regularly paid loans: its rate and heads (bLoanRebatParameter; dLoanRebate reads it).
+CREATE TABLE LoanRebatePara (
+  Code int NOT NULL,
+  InstPaidDay int,
+  MinInst int,
+  CalculateOn int,
+  CalculateOnCloseAc int,
+  RebatePer decimal(9,4),
+  PayorderAc numeric(18,0),
+  RebatePLAcNo numeric(18,0),
+  RebateRecGLAcno numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO

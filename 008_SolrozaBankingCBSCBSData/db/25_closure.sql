@@ -229,3 +229,52 @@ ALTER TABLE PendingCharges ADD BranchCode int, ChargesDate datetime, Amount mone
   CollectionDate datetime, TrnType smallint, Operator int, Supervisor int, CollectOperator int,
   CollectSupervisor int, EntryNode int
 GO
+
+-- Account balances drawn for a lottery on the deposits, batch by batch (dLotteryGeneration).
+CREATE TABLE LotteryDataExtraction (
+  BatchId int,
+  BranchCode int,
+  AcNo numeric(18,0),
+  AcName varchar(100),
+  CustomerNumber int,
+  CutoffDateBalance money,
+  CurrentDateBalance money,
+  AcType smallint,
+  AlphaCode varchar(20),
+  GLAccountNumber numeric(18,0),
+  GLAccountName varchar(100),
+  ResPhone1 varchar(20),
+  ResPhone2 varchar(20),
+  OffPhone1 varchar(20),
+  OffPhone2 varchar(20),
+  CellPhone varchar(20),
+  ContactPhoneNo varchar(20),
+  CellNo1 varchar(20),
+  CellNo2 varchar(20),
+  CustCell varchar(20),
+  WorkingDate datetime,
+  EntryOpr int,
+  EntryTime datetime
+)
+GO
+-- A closed loan's repayment record kept for the customer relationship (dAcClosing, by position).
+CREATE TABLE LoanCRMDetail (
+  Acno numeric(18,0),
+  CustomerNumber int,
+  BaseType smallint,
+  CustomerType smallint,
+  AcType smallint,
+  Name varchar(100),
+  ClosingDate datetime,
+  Principle money,
+  NumberOfInst int,
+  InstalmentAmount money,
+  LoanMaturityDate datetime,
+  Penal money,
+  CloseDelayDays int,
+  IrregularInstalment int,
+  InterestWaiver money,
+  ChargesWaiver money,
+  FirstInstDate datetime
+)
+GO

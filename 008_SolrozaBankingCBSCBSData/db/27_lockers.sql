@@ -302,3 +302,108 @@ ALTER TABLE TrnLocker ALTER COLUMN Auto int NOT NULL
 GO
 ALTER TABLE TrnLocker ADD PRIMARY KEY (BranchCode, TrnDate, Auto)
 GO
+
+-- A locker let to another customer, and a locker moved to another type (dLockerHolderChange,
+-- dLockerTypeChange); the rent a type charged before a change (dLockerBranchParameter).
+CREATE TABLE LockerHolderChange (
+  Auto int IDENTITY(1,1) NOT NULL,
+  LockerAuto int,
+  OldCustomerNumber int,
+  NewCustomerNumber int,
+  EntryDate datetime,
+  EntryNode varchar(20),
+  Operator int,
+  AuthoDate datetime,
+  AuthoNode varchar(20),
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LockerTypeChange (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  LockerNumber int,
+  LockerType varchar(10),
+  NewLockerType varchar(10),
+  EntryDate datetime,
+  EntryNode varchar(20),
+  Operator int,
+  AuthoDate datetime,
+  AuthoNode varchar(20),
+  Supervisor int,
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE LockerRentHistory (
+  Auto int NOT NULL,
+  BranchCode int,
+  LockerType varchar(10),
+  TrnDate datetime,
+  OldPeriod smallint,
+  NewPeriod smallint,
+  OldLockerRent money,
+  NewLockerRent money,
+  Operator int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Locker rent by branch, type and rent period (dLockerBranchSUBPara).
+CREATE TABLE LockerBranchSUBPara (
+  BranchCode int NOT NULL,
+  LockerType varchar(10) NOT NULL,
+  RentPeriod smallint NOT NULL,
+  LockerRent money,
+  StaffRent money,
+  EffectiveDate datetime,
+  ExpiryDate datetime,
+  Opr int,
+  EntryNode int,
+  CorrOpr int,
+  CorrNode int,
+  PRIMARY KEY (BranchCode, LockerType, RentPeriod)
+)
+GO
+-- Lockers whose operation is stopped and later released (dLockerAccount; clsReport3 prints them).
+CREATE TABLE LockerOprStopHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  StopMarkedBy int,
+  StopMarkedDate datetime,
+  StopMarkedTime datetime,
+  MarkReason varchar(200),
+  StopUnMarkedBy int,
+  StopUnMarkedDate datetime,
+  StopUnMarkedTime datetime,
+  UnMarkReason varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Lockers by branch and type counted by status on a date (dLocker.TransferForLockerSummary).
+CREATE TABLE LockerHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  TrnDate datetime,
+  BranchCode int,
+  LockerType varchar(10),
+  Vacant int,
+  Allotment int,
+  Surrenderd int,
+  Freezed int,
+  Removed int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- A locker's rent due date moved (dLockerAccount).
+CREATE TABLE LockerDueDateUpdation (
+  Auto int IDENTITY(1,1) NOT NULL,
+  BranchCode int,
+  AcNo numeric(18,0),
+  DueDate datetime,
+  EnteredBy int,
+  EntryDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -810,3 +810,270 @@ CREATE TABLE TrnIBStudentFeesPay (
   PRIMARY KEY (DailiyAuto, TrnDate, BranchCode)
 )
 GO
+
+-- Internet-banking activations entered for a customer, waiting to be passed (dUsers).
+CREATE TABLE IBUserActivationEntry (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Custno int,
+  FinalString varchar(500),
+  PrefUserid varchar(50),
+  Operator int,
+  CustEmailId varchar(100),
+  TransEmailId varchar(100),
+  EmailPwdReq smallint,
+  MobileNumber varchar(20),
+  CellProviderId smallint,
+  SMSPwdReq smallint,
+  BranchCode int,
+  EBankingAllowed smallint,
+  ThumbImpressionReq smallint,
+  SecurityQuestionReq smallint,
+  ImageCaptchaReq smallint,
+  AddressType varchar(20),
+  Authorised smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Internet-banking menu rights of a user on an account (dIBMenuRights).
+CREATE TABLE IBMenuRights (
+  UserId varchar(50) NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  AccessRights varchar(100),
+  PRIMARY KEY (UserId, AcNo)
+)
+GO
+-- Credit cards issued through the mobile (GPRS) channel (dGPRSCreditCardMaster).
+CREATE TABLE GPRSCreditCardMaster (
+  Auto int NOT NULL,
+  BranchCode int,
+  CustNo int,
+  CardNumber varchar(20),
+  CardType smallint,
+  Currency varchar(5),
+  EmbossLine1 varchar(100),
+  BirthPlace varchar(100),
+  ActivationDate datetime,
+  ExpiryDate datetime,
+  CreditLimit money,
+  CashLimit money,
+  AvailableCreditLimit money,
+  AvailableCashLimit money,
+  BilledAmount money,
+  MinimumAmountDue money,
+  PaymentDueDate datetime,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Financial-inclusion cards of daily-deposit accounts, exported to the card maker and their numbers
+-- imported back; a lost card's number moved to FiCardLostDetails (dCustomer).
+CREATE TABLE FICardDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  AcNo numeric(18,0),
+  CardNo numeric(18,0),
+  Exported smallint,
+  ExportBy int,
+  ExpDate datetime,
+  ImpBy int,
+  ImpDate datetime,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE FiCardLostDetails (
+  Auto int IDENTITY(1,1) NOT NULL,
+  RefAuto int,
+  AcNo numeric(18,0),
+  CardNo numeric(18,0),
+  LostDate datetime,
+  LostRemark varchar(200),
+  LostBy int,
+  ReValidDate datetime,
+  ReValidRemark varchar(200),
+  ReValidBy int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Nominee changes asked for through internet banking, waiting to be taken up (dNominees).
+CREATE TABLE IBNominees (
+  IBAuto int IDENTITY(1,1) NOT NULL,
+  NomineeAuto int,
+  BranchCode int,
+  Acno numeric(18,0),
+  Name varchar(100),
+  RelationCode smallint,
+  BirthDate datetime,
+  NomineeNo smallint,
+  Percentage decimal(9,4),
+  Status smallint,
+  ReqRecDate datetime,
+  ReqStatus smallint,
+  ReqSupervisor int,
+  ReqProcessTime datetime,
+  PRIMARY KEY (IBAuto)
+)
+GO
+-- Internet/mobile banking PINs generated and printed for a customer (dIBUserMaster, dMBUserMaster).
+CREATE TABLE IBPinGenerateHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  PinType varchar(10),
+  CustId int,
+  UserID varchar(50),
+  OldPin varchar(100),
+  NewPin varchar(100),
+  GenerateTime datetime,
+  WorkingDate datetime,
+  Oprerator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+CREATE TABLE IBPinPrintHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
+  PinType varchar(10),
+  CustId int,
+  UserID varchar(50),
+  PrintTime datetime,
+  WorkingDate datetime,
+  Oprerator int,
+  TerminalID int,
+  ClientIP varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO
+-- Payments to and purchases on a mobile-channel credit card (dTrnIBPayments, dGPRSCreditCardTrn).
+CREATE TABLE GPRSCreditCardTrn (
+  Auto int NOT NULL,
+  CardNumber varchar(20),
+  TrnDate datetime,
+  CrDr smallint,
+  Amount money,
+  DebitAcNo numeric(18,0),
+  POSNO varchar(20),
+  Particulars varchar(200),
+  Scrollid int,
+  Billed smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Transfers made through internet banking, leg by leg (dIBUserMaster reads them for its reports).
+CREATE TABLE IBTrnLog (
+  TrnDate datetime,
+  TScrollId int,
+  Acno numeric(18,0),
+  CrDr varchar(2),
+  Amount money,
+  CurrencyCode varchar(10),
+  Particulars varchar(200),
+  ModuleType smallint,
+  Status smallint
+)
+GO
+-- Payees offered through internet banking, each with the GL head paid into: bill-pay companies, fee
+-- institutes, insurance companies, pilgrimage operators, third-party product companies and their
+-- schemes (dTrnIBPayments; statistics code tables of dStatistics).
+CREATE TABLE IBBillPayCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBFeesPayInstituteMaster (
+  Code smallint NOT NULL,
+  InstitutionName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBInsuranceCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBPilgrimMaster (
+  Code smallint NOT NULL,
+  PilgrimName varchar(100),
+  GLAccountNo numeric(18,0),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBTPPCompanyMaster (
+  Code smallint NOT NULL,
+  CompanyName varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+CREATE TABLE IBTPPScheme (
+  CompanyCode smallint NOT NULL,
+  ProductCode varchar(20) NOT NULL,
+  ProductName varchar(100),
+  ProductType smallint,
+  UnitAmount money,
+  UnitCurrency varchar(10),
+  PeriodMonths int,
+  PRIMARY KEY (CompanyCode, ProductCode)
+)
+GO
+-- Internet-banking sessions open now (customers', administrators') and the log-ins behind them
+-- (dIBUserMaster lists the users logged in).
+CREATE TABLE IBLoginDetails (
+  UniqueId varchar(100) NOT NULL,
+  UserId varchar(50),
+  IpAddress varchar(50),
+  LogIn datetime,
+  LogOut datetime,
+  PRIMARY KEY (UniqueId)
+)
+GO
+CREATE TABLE IBCurrentSessions (
+  UniqueId varchar(100) NOT NULL,
+  UserId varchar(50),
+  PRIMARY KEY (UniqueId)
+)
+GO
+CREATE TABLE IBAdminCurrentSessions (
+  UniqueId varchar(100) NOT NULL,
+  AdminUserId varchar(50),
+  PRIMARY KEY (UniqueId)
+)
+GO
+-- Tax payees an internet-banking user has registered (dTaxLocation).
+CREATE TABLE IBTaxPayee (
+  Code int NOT NULL,
+  UserId varchar(50) NOT NULL,
+  AcNo numeric(18,0) NOT NULL,
+  IsActive smallint,
+  Status smallint,
+  PRIMARY KEY (Code, UserId, AcNo)
+)
+GO
+-- A mobile-channel customer's saved payees (bGPRSFavourites / dGPRSFavourites).
+CREATE TABLE GPRSFavourites (
+  Code int NOT NULL,
+  CustId int,
+  FunctionId int,
+  CreditAcNo numeric(18,0),
+  RecBankCode varchar(20),
+  Particulars varchar(200),
+  EntryTime datetime,
+  PRIMARY KEY (Code)
+)
+GO
+-- Customers' enquiries sent by SMS, taken up by the branches of their city (dCashDepoScrollMst;
+-- clsReportHO lists them).
+CREATE TABLE GeneralEnquriyMessage (
+  Auto int IDENTITY(1,1) NOT NULL,
+  CustId int,
+  CityName varchar(50),
+  IsProcessed smallint,
+  ProcessDate datetime,
+  ProcessBy int,
+  ProcessTime datetime,
+  ProcessNode int,
+  ProcessRemarks varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO

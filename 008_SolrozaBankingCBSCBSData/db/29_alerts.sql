@@ -180,3 +180,12 @@ CREATE TABLE URLSMSParameters (
   PRIMARY KEY (Auto)
 )
 GO
+
+-- Authorities that order a customer black-listed (bInstructingAuthority / dInstructingAuthority;
+-- BlackListedCustomers.InstructingAuthority names one).
+CREATE TABLE InstructingAuthority (
+  Code int NOT NULL,
+  Descr varchar(100),
+  PRIMARY KEY (Code)
+)
+GO

@@ -407,3 +407,15 @@ CREATE TABLE TaxMaster (
   PRIMARY KEY (Code)
 )
 GO
+
+-- Government challans and the heads each may be paid under (bGovtChallanMaster / dGovtChallanMaster).
+CREATE TABLE GovtChallanMaster (
+  ChallanNo smallint IDENTITY(1,1) NOT NULL,
+  ChallanDesc varchar(100),
+  MinorHeadAllowed varchar(200),
+  GovtHeadAllowed varchar(200),
+  GovtSubHeadAllowed varchar(200),
+  ReqPANTAN smallint,
+  PRIMARY KEY (ChallanNo)
+)
+GO

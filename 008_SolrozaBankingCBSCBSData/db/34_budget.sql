@@ -503,3 +503,113 @@ CREATE TABLE STMAP (
   PRIMARY KEY (REPNO, ALMNO)
 )
 GO
+
+-- The weekly (Friday) return: its parameters per report and the lines of each report with the GL
+-- ranges summed into them (dFriday; dALM and dGLStatisticRep read the return's dates).
+CREATE TABLE FridayParameters (
+  ReportCode int NOT NULL,
+  PreviousDate datetime,
+  CurrentDate datetime,
+  TypeOfReport smallint,
+  PrintingFormat smallint,
+  StatmentFrequency smallint,
+  DaysForUpdation smallint,
+  AmountRoundOff smallint,
+  CreateAsciiFile smallint,
+  PRIMARY KEY (ReportCode)
+)
+GO
+CREATE TABLE FridayMaster (
+  ReportCode int NOT NULL,
+  RecordType smallint,
+  AcNo int NOT NULL,
+  Description varchar(100),
+  HeadOfficeCode varchar(20),
+  Coloumn smallint,
+  TotalItem smallint,
+  TotalLevel smallint,
+  AccountNature smallint,
+  PreviousAmount money,
+  CurrentAmount money,
+  AmountPercentage decimal(9,4),
+  SGlAcno1 numeric(18,0), EGlAcno1 numeric(18,0),
+  SGlAcno2 numeric(18,0), EGlAcno2 numeric(18,0),
+  SGlAcno3 numeric(18,0), EGlAcno3 numeric(18,0),
+  SGlAcno4 numeric(18,0), EGlAcno4 numeric(18,0),
+  SGlAcno5 numeric(18,0), EGlAcno5 numeric(18,0),
+  SGlAcno6 numeric(18,0), EGlAcno6 numeric(18,0),
+  SGlAcno7 numeric(18,0), EGlAcno7 numeric(18,0),
+  SGlAcno8 numeric(18,0), EGlAcno8 numeric(18,0),
+  SGlAcno9 numeric(18,0), EGlAcno9 numeric(18,0),
+  SGlAcno10 numeric(18,0), EGlAcno10 numeric(18,0),
+  SGlAcno11 numeric(18,0), EGlAcno11 numeric(18,0),
+  SGlAcno12 numeric(18,0), EGlAcno12 numeric(18,0),
+  PreviousAccountTotal smallint,
+  CurrentAccountTotal smallint,
+  Indicator smallint,
+  PRIMARY KEY (ReportCode, AcNo)
+)
+GO
+-- Amounts of a base date spread over date buckets for the ALM statements (dALM, dGLStatisticRep).
+CREATE TABLE FridayDate (
+  BaseDt datetime,
+  FromDt datetime,
+  ToDate datetime,
+  Amount money
+)
+GO
+
+-- The bank's own investments that the ALM statements spread over their buckets (dALM): deposits
+-- placed with correspondent banks, and securities bought, with their type and security masters.
+CREATE TABLE IB_CorrBankMaster (
+  TranId int NOT NULL,
+  BankCode varchar(20),
+  BankName varchar(100),
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_BankDeposit (
+  Docno int NOT NULL,
+  Series varchar(20),
+  FDReceiptNo varchar(20),
+  CorrBankTranId int,
+  Amount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  WithdrawalDate datetime,
+  Authoind smallint,
+  Status smallint,
+  PRIMARY KEY (Docno)
+)
+GO
+CREATE TABLE IB_SecTypeMaster (
+  TranId int NOT NULL,
+  TypeCode varchar(20),
+  TypeName varchar(100),
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_SecurityMaster (
+  SecurityCode int NOT NULL,
+  SecurityName varchar(100),
+  MaturityDate datetime,
+  PRIMARY KEY (SecurityCode)
+)
+GO
+CREATE TABLE IB_SecPurchase (
+  TranId int NOT NULL,
+  Docno int,
+  PurchaseDate datetime,
+  WithdrawalDate datetime,
+  Authoind smallint,
+  Status smallint,
+  PRIMARY KEY (TranId)
+)
+GO
+CREATE TABLE IB_SecPurchaseDet (
+  TranId int,
+  SecurityCode int,
+  SecType varchar(20),
+  BalAmt money
+)
+GO

@@ -318,3 +318,85 @@ CREATE TABLE StatementPrintLogDetail (
   PrintFormat smallint
 )
 GO
+
+-- Inspections allotted to an officer for a branch (bInspectionAllocation / dInspectionAllocation).
+CREATE TABLE InspectionAllocation (
+  InspAuto int IDENTITY(1,1) NOT NULL,
+  InspBranch int,
+  InspOfficer int,
+  AuditType smallint,
+  AuditStartDate datetime,
+  InspStartDate datetime,
+  InsEndDate datetime,
+  SolveDate datetime,
+  Remarks varchar(200),
+  EntryDate datetime,
+  EntryNode int,
+  Opr int,
+  Status smallint,
+  PRIMARY KEY (InspAuto)
+)
+GO
+-- The questions answered in an inspection and the remarks on them (bInspectionTrn / dInspectionTrn).
+CREATE TABLE InspectionTrn (
+  Auto int IDENTITY(1,1) NOT NULL,
+  InspAuto int,
+  InspType smallint,
+  QuesType smallint,
+  QuesCode smallint,
+  Nature smallint,
+  Number1 int,
+  Amount1 money,
+  Remarks1 varchar(200),
+  OfficerRemarks varchar(200),
+  ManagerRemarks varchar(200),
+  MgmtRemarks varchar(200),
+  Opr int,
+  Spr int,
+  Authoriesd smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Accounts whose statements came back undelivered; the statement runs by frequency skip them
+-- (dAccounts, dDailytransactions, dJointNames, dLimitAccount, dIntRateMaster).
+CREATE TABLE IOReturn (
+  Acno numeric(18,0),
+  Status smallint
+)
+GO
+-- Statements by e-mail stopped or changed for an account (dStatementByEmail; clsReport3 lists them).
+CREATE TABLE HistoryOfStatementByEmail (
+  Auto int IDENTITY(1,1) NOT NULL,
+  Acno numeric(18,0),
+  CustNo int,
+  TrnDate datetime,
+  EmailId varchar(100),
+  AdditionalEmailId varchar(100),
+  Frequency smallint,
+  PaymentDueDate datetime,
+  Disabled smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Letters sent to an account holder and acknowledged (dAccountMaster).
+CREATE TABLE LetterAcknowledgment (
+  AcNo numeric(18,0),
+  ReceiveDate datetime,
+  Remarks varchar(200),
+  ReceiveOpr smallint
+)
+GO
+-- Remarks logged on an inspection's questions (bInspAuditLog / dInspAuditLog).
+CREATE TABLE InspAuditLog (
+  Auto int IDENTITY(1,1) NOT NULL,
+  InspAuto int,
+  QuesCode smallint,
+  Remarks varchar(200),
+  EntryDate datetime,
+  EntryNode int,
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO
