@@ -10,12 +10,23 @@ Imports Solroza.Banking.CBS.Enums
 ' The web service in its ASP.NET host, started the way the README starts it, on this machine's loopback.
 Public Class BrivoToTests
 
+    ' A free port whose next port (serve.sh's FastCGI port) is free too: the open connections of the
+    ' tests before hold ephemeral ports, and a FastCGI host that can't bind its port leaves nginx at 502.
     Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Dim p As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-        Return p
+        Do
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            Dim p As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+            Dim n As New TcpListener(IPAddress.Loopback, p + 1)
+            Try
+                n.Start()
+                n.Stop()
+                Return p
+            Catch ex As SocketException
+            Finally
+                l.Stop()
+            End Try
+        Loop
     End Function
 
     ' Starts serve.sh beside the site folder, waits for the WSDL and hands the service's address to the call.
