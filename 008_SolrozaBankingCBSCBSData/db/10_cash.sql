@@ -337,3 +337,8 @@ CREATE TABLE FPartyMst (
   PRIMARY KEY (BranchCode)
 )
 GO
+-- Foreign currency denominations (dReceiptPayment.GetLastNo numbers SrNo max + 1; the code names no other column).
+CREATE TABLE FCurrencyDenomination (
+  SrNo int
+)
+GO

@@ -985,3 +985,12 @@ CREATE TABLE LoanRebatePara (
   PRIMARY KEY (Code)
 )
 GO
+-- Loan pre-closure parameters by account type, currency and from-month (iCBSData reads and deletes them
+-- by AcType and CurrencyCode and saves them through UpdateDataTable; the code names no other column).
+CREATE TABLE LoanPreCloserPara (
+  AcType smallint NOT NULL,
+  CurrencyCode varchar(10) NOT NULL,
+  FromMonth int NOT NULL,
+  PRIMARY KEY (AcType, CurrencyCode, FromMonth)
+)
+GO

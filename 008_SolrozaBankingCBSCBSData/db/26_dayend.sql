@@ -621,3 +621,18 @@ ALTER TABLE TrnCrossCurrency ADD ExportedInCurrPurSales smallint
 GO
 ALTER TABLE TrnCurrencyConversion ADD ExportedInCurrPurSales smallint
 GO
+-- Quarter-end interest-in-suspense balances of loan accounts (dBalances.BalTransferFromAccounts inserts eight
+-- values by position: acno, date, interestind7, penalinterestind7, 0, pending charges, insurance, NPA interest;
+-- GetQuarterEndInterestInd7Bal sums them by acno and trndate). The fifth value is always 0 and no code names
+-- or reads it.
+CREATE TABLE Interest7Balances (
+  Acno numeric(18,0),
+  TrnDate datetime,
+  InterestInd7 money,
+  InterestInd7Penal money,
+  Value5 money,
+  PendingCharges money,
+  Insurance money,
+  NPAInt money
+)
+GO

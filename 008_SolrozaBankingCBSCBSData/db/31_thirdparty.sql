@@ -605,3 +605,11 @@ CREATE TABLE InsuranceAcMapping (
   PRIMARY KEY (Auto)
 )
 GO
+-- Bullion categories (dBullionRates.GetBullionCategoryList by BullionType; ClsReport2 looks a purity
+-- description up by Code).
+CREATE TABLE BullionCategories (
+  BullionType smallint,
+  Code smallint,
+  PurityDescr varchar(100)
+)
+GO

@@ -613,3 +613,19 @@ CREATE TABLE IB_SecPurchaseDet (
   BalAmt money
 )
 GO
+-- Statistical statement lines per report, date and branch (dGLStatisticRep.FillGLPLStBrwise/InsertGLPLSt;
+-- ValidateFields reads it by REPDATE and REPNO; dates held as yyyyMMdd numbers, branch "HO" when none).
+CREATE TABLE GLPLStData (
+  RepNo smallint,
+  ALMNo int,
+  ALMDesc varchar(255),
+  RepDate int,
+  Amount money,
+  AmountInHN money,
+  AmountInTH money,
+  AmountInLac money,
+  AmountInCr money,
+  RefNo int,
+  BranchCode varchar(10)
+)
+GO
