@@ -698,3 +698,25 @@ CREATE TABLE GroupBalanceAccounts (
   PRIMARY KEY (Acno)
 )
 GO
+-- Pending vouchers awaiting dual approval with the branch limit they are compared with
+-- (dAuthorisation.getListForTrnApproved lists those whose CurrencyAmount reaches CompareAmount; the
+-- columns in the order its back-dated union appends by position). Rows, limit and filters as
+-- dPassingLevel.IsTrnApproved selects one voucher; a voucher is pending while its approval status is 0.
+CREATE VIEW vTrnApproval AS
+  SELECT d.Auto, d.TrnDate, d.Acno, d.CurrencyCode, d.Amount, d.BranchCode, d.TransactionCode,
+  d.CurrencyAmount, d.CrDr, d.Operator, d.EntryNode, d.CurrencyRate, d.VoucherType, d.VoucherTakenFrom,
+  d.ScrollID, d.SystemGenerated,
+  CASE d.BranchCode - d.TransactionCode
+    WHEN 0 THEN CASE d.CrDr WHEN 1 THEN t.CreditCash WHEN 2 THEN t.CreditClearing WHEN 3 THEN t.CreditTransfer
+      WHEN 4 THEN t.DebitCash WHEN 5 THEN t.DebitClearing WHEN 6 THEN t.DebitTransfer END
+    ELSE CASE d.CrDr WHEN 1 THEN t.IBCreditCash WHEN 2 THEN t.IBCreditClearing WHEN 3 THEN t.IBCreditTransfer
+      WHEN 4 THEN t.IBDebitCash WHEN 5 THEN t.IBDebitClearing WHEN 6 THEN t.IBDebitTransfer END
+  END AS CompareAmount,
+  d.CashierAuto
+  FROM DailyTransactions d
+  INNER JOIN BranchTrnLimit t ON d.CurrencyCode = t.CurrencyCode AND d.BranchCode = t.BranchCode
+  LEFT OUTER JOIN TrnApproval a ON d.BranchCode = a.BranchCode AND d.TrnDate = a.TrnDate AND d.Auto = a.DailyAuto
+  LEFT OUTER JOIN CashierTransactions c ON c.Auto = d.CashierAuto AND c.TrnDate = d.TrnDate AND c.BranchCode = d.BranchCode
+  WHERE d.Status = 0 AND d.Authorised = 0 AND d.Type < 26 AND d.VoucherType <> 1041
+  AND ISNULL(c.OptionId, 0) NOT IN (5, 8, 13, 14, 15) AND ISNULL(a.Status, 0) = 0
+GO
