@@ -88,7 +88,7 @@ Public Class DataLayerTests
         End Try
         ' A branch's first voucher of the day is numbered branch * 100000 + 1, the next ones follow on.
         Dim iLast As Integer = CInt(db.Scalar("select isnull(max(auto), 0) from dailytransactions where branchcode = 1001 and trndate = '14-Dec-2026'"))
-        Assert.Equal(If(iLast = 0, 100001, iLast + 1), New dDailytransactions().GetNextDailyAutoBySP(1001, #12/14/2026#))
+        Assert.Equal(If(iLast = 0, 1001 * 100000 + 1, iLast + 1), New dDailytransactions().GetNextDailyAutoBySP(1001, #12/14/2026#))
     End Sub
 
 
