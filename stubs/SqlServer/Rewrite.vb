@@ -70,7 +70,8 @@ Public Module Rewrite
                     r.Add(New Tok(TT.W, q, True))
                 Case TSqlTokenType.AsciiStringLiteral : r.Add(New Tok(TT.S, s))
                 Case TSqlTokenType.UnicodeStringLiteral : r.Add(New Tok(TT.S, s.Substring(1)))
-                Case TSqlTokenType.Integer, TSqlTokenType.Numeric, TSqlTokenType.Real, TSqlTokenType.Money : r.Add(New Tok(TT.N, s))
+                Case TSqlTokenType.Integer, TSqlTokenType.Numeric, TSqlTokenType.Real : r.Add(New Tok(TT.N, s))
+                Case TSqlTokenType.Money : r.Add(New Tok(TT.N, s.TrimStart("$"c))) ' $0.00: a money constant
                 Case TSqlTokenType.Variable : r.Add(New Tok(TT.V, s))
                 Case Else
                     If s.Length > 0 AndAlso (Char.IsLetter(s(0)) OrElse s(0) = "_"c) Then
