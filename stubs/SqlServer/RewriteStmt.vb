@@ -201,12 +201,24 @@ Partial Public Module Rewrite
 
     ' ---- old outer joins ----
 
-    ''' <summary>FROM a, b WHERE a.x *= b.y -> FROM a LEFT JOIN b ON a.x = b.y (=* the other way).</summary>
+    ''' <summary>FROM a, b WHERE a.x *= b.y -> FROM a LEFT JOIN b ON a.x = b.y (=* the other way), in each SELECT of a UNION.</summary>
     Friend Sub OldJoins(ByVal l As List(Of Tok))
-        Dim f = Find(l, 0, "FROM"), w = Find(l, 0, "WHERE")
-        If f < 0 OrElse w < f Then Exit Sub
+        Dim s = 0
+        While s < l.Count
+            Dim u = Find(l, s, "UNION", "EXCEPT", "INTERSECT")
+            If u < 0 Then u = l.Count
+            s = OldJoinsAt(l, s, u) + 1
+        End While
+    End Sub
+
+    ''' <summary>OldJoins for the SELECT in l(s) .. l(u - 1); returns where that SELECT now ends.</summary>
+    Private Function OldJoinsAt(ByVal l As List(Of Tok), ByVal s As Integer, ByVal u As Integer) As Integer
+        Dim f = Find(l, s, "FROM"), w = Find(l, s, "WHERE")
+        If f < 0 OrElse w < f OrElse w >= u Then Return u
         Dim e = w + 1
         While e < l.Count AndAlso Not l(e).Is("GROUP", "HAVING", "ORDER", "UNION", "EXCEPT", "INTERSECT", "FOR", "OPTION") AndAlso Not (l(e).K = TT.R AndAlso l(e).U.StartsWith("LIMIT")) : e += 1 : End While
+        Dim oj As Predicate(Of Tok) = Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")
+        If Not l.GetRange(w, e - w).Exists(Function(t) oj(t) OrElse t.K = TT.G AndAlso t.Kids.Exists(oj)) Then Return u
         ' the WHERE's AND terms
         Dim terms As New List(Of List(Of Tok)) From {New List(Of Tok)}
         Dim betw = False
@@ -220,6 +232,10 @@ Partial Public Module Rewrite
         Dim refs = items.Select(Function(it) Chain(it)(0)).ToList()
         Dim joins As New Dictionary(Of Integer, List(Of List(Of Tok)))
         Dim rest As New List(Of List(Of Tok))
+        For n = 0 To terms.Count - 1
+            ' (a.x *= b.y): the term in brackets
+            If terms(n).Count = 1 AndAlso terms(n)(0).K = TT.G AndAlso terms(n)(0).Kids.Exists(oj) AndAlso Not terms(n)(0).Kids.Exists(Function(t) t.Is("AND", "OR")) Then terms(n) = terms(n)(0).Kids
+        Next
         For Each tm In terms
             Dim op = tm.FindIndex(Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*"))
             If op <= 0 Then rest.Add(tm) : Continue For
@@ -252,7 +268,8 @@ Partial Public Module Rewrite
         l.RemoveRange(f + 1, e - f - 1)
         If nw.Count > 0 Then nf.Add(Kw("WHERE")) : nf.AddRange(nw)
         l.InsertRange(f + 1, nf)
-    End Sub
+        Return u + f + 1 + nf.Count - e
+    End Function
 
     ' ---- DDL ----
 
