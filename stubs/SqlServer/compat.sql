@@ -43,6 +43,16 @@ BEGIN
       END IF;
     END LOOP;
   END LOOP;
+  -- a date compared with a number: T-SQL converts the number to a date (days from 1900-01-01)
+  FOREACH o IN ARRAY ARRAY['=', '<>', '<', '>', '<=', '>='] LOOP
+    f := CASE o WHEN '=' THEN 'eq' WHEN '<>' THEN 'ne' WHEN '<' THEN 'lt' WHEN '>' THEN 'gt' WHEN '<=' THEN 'le' ELSE 'ge' END;
+    FOREACH t IN ARRAY ARRAY['integer', 'numeric'] LOOP
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_d%s(timestamp, %s) RETURNS boolean LANGUAGE sql IMMUTABLE AS ''SELECT $1 %s timestamp ''''1900-01-01'''' + $2 * interval ''''1 day''''''', f, t, o);
+      IF to_regoperator(o || '(timestamp,' || t || ')') IS NULL THEN
+        EXECUTE format('CREATE OPERATOR %s (LEFTARG = timestamp, RIGHTARG = %s, FUNCTION = tsql_d%s)', o, t, f);
+      END IF;
+    END LOOP;
+  END LOOP;
   -- number LIKE pattern (the rewrite writes ILIKE)
   FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'numeric'] LOOP
     EXECUTE format('CREATE OR REPLACE FUNCTION tsql_nlike(%s, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS ''SELECT $1::text ILIKE $2''', t);
