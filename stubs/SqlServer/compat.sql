@@ -145,6 +145,8 @@ CREATE OR REPLACE FUNCTION tsql_convert(n numeric, style integer) RETURNS text L
   SELECT CASE style WHEN 1 THEN to_char(n, 'FM999,999,999,999,990.00') WHEN 2 THEN round(n, 4)::text ELSE n::text END $$;
 CREATE OR REPLACE FUNCTION tsql_convert(n double precision, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT n::text';
 CREATE OR REPLACE FUNCTION tsql_convert(s text, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT s';
+-- datetime - datetime is a datetime in T-SQL (the time since 1900-01-01)
+CREATE OR REPLACE FUNCTION tsql_convert(i interval, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT tsql_convert(timestamp ''1900-01-01'' + i, style)';
 -- CONVERT(datetime, string, style)
 CREATE OR REPLACE FUNCTION tsql_todate(s text, style integer) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE WHEN style % 100 IN (1, 10) THEN to_timestamp(s, 'MM/DD/YYYY')::timestamp
