@@ -174,6 +174,7 @@ CREATE OR REPLACE FUNCTION stuff(s text, st integer, n integer, r text) RETURNS 
   'SELECT CASE WHEN st >= 1 AND st <= length(s) AND n >= 0 THEN overlay(s PLACING coalesce(r, '''') FROM st FOR n) END';
 CREATE OR REPLACE FUNCTION str(x double precision, n integer DEFAULT 10, p integer DEFAULT 0) RETURNS text LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE WHEN length(v) > n THEN repeat('*', n) ELSE lpad(v, n) END FROM (SELECT round(x::numeric, least(greatest(p, 0), 16))::text AS v) q $$;
+CREATE OR REPLACE FUNCTION str(x text, n integer DEFAULT 10, p integer DEFAULT 0) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT str(x::double precision, n, p)';
 CREATE OR REPLACE FUNCTION isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE AS
   $$SELECT CASE WHEN $1 COLLATE "C" ~ '^\s*[-+]?([0-9]+\.?[0-9]*|\.[0-9]+)([eE][-+]?[0-9]+)?\s*$' THEN 1 ELSE 0 END$$;
 CREATE OR REPLACE FUNCTION isnumeric(numeric) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT 1';
