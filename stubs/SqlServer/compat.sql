@@ -158,6 +158,7 @@ CREATE OR REPLACE FUNCTION tsql_todate(d timestamp, style integer) RETURNS times
 -- strings
 CREATE OR REPLACE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 CREATE OR REPLACE FUNCTION len(numeric) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length($1::text)';
+CREATE OR REPLACE FUNCTION len(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT len(tsql_convert($1, 0))';
 CREATE OR REPLACE FUNCTION left(numeric, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT left($1::text, $2)';
 CREATE OR REPLACE FUNCTION right(numeric, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT right($1::text, $2)';
 CREATE OR REPLACE FUNCTION ltrim(numeric) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT $1::text';
