@@ -66,6 +66,7 @@ END $$;
 
 -- ISNULL(a, b); ISNULL(a, literal) converts the literal to a's type as T-SQL does ('' is 0 / 1900-01-01)
 CREATE OR REPLACE FUNCTION isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE OR REPLACE FUNCTION isnull(text, numeric) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2::text)';
 CREATE OR REPLACE FUNCTION isnull_lit(text, text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE OR REPLACE FUNCTION isnull_lit(bpchar, text) RETURNS bpchar LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2::bpchar)';
 CREATE OR REPLACE FUNCTION isnull_lit(smallint, text) RETURNS smallint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::numeric::smallint, 0::smallint)';
