@@ -59,6 +59,19 @@ if [ -n "$CREATED" ]; then
   if [ -f "$DIR/compat.sql" ]; then
     PGPASSWORD=$CBS_PASSWORD "$PGBIN/psql" -h 127.0.0.1 -p "$PGPORT" -U "$CBS_USER" -d "$DB" -v ON_ERROR_STOP=1 -q -f "$DIR/compat.sql" || fail
   fi
+  # a string put into a number column (INSERT, UPDATE) converts as in T-SQL; casts between built-in
+  # types are the superuser's to make
+  psql_admin -d "$DB" <<'SQL' || fail
+DO $$ DECLARE s text; t text; BEGIN
+  FOREACH s IN ARRAY ARRAY['text', 'varchar', 'bpchar'] LOOP
+    FOREACH t IN ARRAY ARRAY['smallint', 'integer', 'bigint', 'numeric', 'real', 'double precision'] LOOP
+      IF NOT EXISTS (SELECT 1 FROM pg_cast WHERE castsource = s::regtype AND casttarget = t::regtype) THEN
+        EXECUTE format('CREATE CAST (%s AS %s) WITH INOUT AS ASSIGNMENT', s, t);
+      END IF;
+    END LOOP;
+  END LOOP;
+END $$;
+SQL
   shopt -s nullglob; export LC_COLLATE=C
   FILES=("$DIR"/../../008_SolrozaBankingCBSCBSData/db/*.sql)
   if [ ${#FILES[@]} -gt 0 ]; then
