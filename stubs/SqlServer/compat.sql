@@ -43,6 +43,16 @@ BEGIN
       END IF;
     END LOOP;
   END LOOP;
+  -- a date compared with a number: T-SQL converts the number to a date (days from 1900-01-01)
+  FOREACH o IN ARRAY ARRAY['=', '<>', '<', '>', '<=', '>='] LOOP
+    f := CASE o WHEN '=' THEN 'eq' WHEN '<>' THEN 'ne' WHEN '<' THEN 'lt' WHEN '>' THEN 'gt' WHEN '<=' THEN 'le' ELSE 'ge' END;
+    FOREACH t IN ARRAY ARRAY['integer', 'numeric'] LOOP
+      EXECUTE format('CREATE OR REPLACE FUNCTION tsql_d%s(timestamp, %s) RETURNS boolean LANGUAGE sql IMMUTABLE AS ''SELECT $1 %s timestamp ''''1900-01-01'''' + $2 * interval ''''1 day''''''', f, t, o);
+      IF to_regoperator(o || '(timestamp,' || t || ')') IS NULL THEN
+        EXECUTE format('CREATE OPERATOR %s (LEFTARG = timestamp, RIGHTARG = %s, FUNCTION = tsql_d%s)', o, t, f);
+      END IF;
+    END LOOP;
+  END LOOP;
   -- number LIKE pattern (the rewrite writes ILIKE)
   FOREACH t IN ARRAY ARRAY['integer', 'bigint', 'numeric'] LOOP
     EXECUTE format('CREATE OR REPLACE FUNCTION tsql_nlike(%s, text) RETURNS boolean LANGUAGE sql IMMUTABLE AS ''SELECT $1::text ILIKE $2''', t);
@@ -56,6 +66,7 @@ END $$;
 
 -- ISNULL(a, b); ISNULL(a, literal) converts the literal to a's type as T-SQL does ('' is 0 / 1900-01-01)
 CREATE OR REPLACE FUNCTION isnull(anycompatible, anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
+CREATE OR REPLACE FUNCTION isnull(text, numeric) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2::text)';
 CREATE OR REPLACE FUNCTION isnull_lit(text, text) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2)';
 CREATE OR REPLACE FUNCTION isnull_lit(bpchar, text) RETURNS bpchar LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, $2::bpchar)';
 CREATE OR REPLACE FUNCTION isnull_lit(smallint, text) RETURNS smallint LANGUAGE sql IMMUTABLE AS 'SELECT coalesce($1, nullif($2, '''')::numeric::smallint, 0::smallint)';
@@ -135,6 +146,8 @@ CREATE OR REPLACE FUNCTION tsql_convert(n numeric, style integer) RETURNS text L
   SELECT CASE style WHEN 1 THEN to_char(n, 'FM999,999,999,999,990.00') WHEN 2 THEN round(n, 4)::text ELSE n::text END $$;
 CREATE OR REPLACE FUNCTION tsql_convert(n double precision, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT n::text';
 CREATE OR REPLACE FUNCTION tsql_convert(s text, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT s';
+-- datetime - datetime is a datetime in T-SQL (the time since 1900-01-01)
+CREATE OR REPLACE FUNCTION tsql_convert(i interval, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT tsql_convert(timestamp ''1900-01-01'' + i, style)';
 -- CONVERT(datetime, string, style)
 CREATE OR REPLACE FUNCTION tsql_todate(s text, style integer) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE WHEN style % 100 IN (1, 10) THEN to_timestamp(s, 'MM/DD/YYYY')::timestamp
@@ -146,6 +159,7 @@ CREATE OR REPLACE FUNCTION tsql_todate(d timestamp, style integer) RETURNS times
 -- strings
 CREATE OR REPLACE FUNCTION len(text) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
 CREATE OR REPLACE FUNCTION len(numeric) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT length($1::text)';
+CREATE OR REPLACE FUNCTION len(timestamp) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT len(tsql_convert($1, 0))';
 CREATE OR REPLACE FUNCTION left(numeric, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT left($1::text, $2)';
 CREATE OR REPLACE FUNCTION right(numeric, integer) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT right($1::text, $2)';
 CREATE OR REPLACE FUNCTION ltrim(numeric) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT $1::text';
@@ -162,6 +176,7 @@ CREATE OR REPLACE FUNCTION stuff(s text, st integer, n integer, r text) RETURNS 
   'SELECT CASE WHEN st >= 1 AND st <= length(s) AND n >= 0 THEN overlay(s PLACING coalesce(r, '''') FROM st FOR n) END';
 CREATE OR REPLACE FUNCTION str(x double precision, n integer DEFAULT 10, p integer DEFAULT 0) RETURNS text LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE WHEN length(v) > n THEN repeat('*', n) ELSE lpad(v, n) END FROM (SELECT round(x::numeric, least(greatest(p, 0), 16))::text AS v) q $$;
+CREATE OR REPLACE FUNCTION str(x text, n integer DEFAULT 10, p integer DEFAULT 0) RETURNS text LANGUAGE sql IMMUTABLE AS 'SELECT str(x::double precision, n, p)';
 CREATE OR REPLACE FUNCTION isnumeric(text) RETURNS integer LANGUAGE sql IMMUTABLE AS
   $$SELECT CASE WHEN $1 COLLATE "C" ~ '^\s*[-+]?([0-9]+\.?[0-9]*|\.[0-9]+)([eE][-+]?[0-9]+)?\s*$' THEN 1 ELSE 0 END$$;
 CREATE OR REPLACE FUNCTION isnumeric(numeric) RETURNS integer LANGUAGE sql IMMUTABLE AS 'SELECT 1';
