@@ -163,3 +163,55 @@ BEGIN
   RETURN 0
 END
 GO
+
+-- Average balance report (clsReport5.GetAverageBalRep) and the cash-credit register
+-- (clsReport4.GetCreditCashReg, one account a call): fills the table named @TmpTableName with
+-- the accounts of numbers @FromAcno..@ToAcno in currency @BaseCurrency at branch @Branchcode (base
+-- type @Basetype, 0 any), one row each. The callers band and read avgbalance, the average of the
+-- account's closing balances over the days @FromDate..@ToDate; grpid starts at 0 and grpdescr
+-- empty for the bands the report sets. A day's closing balance is that of the account's last
+-- Balances row up to the day, before its first row the first row's opening balance, and with no
+-- rows at all the clear balance; openingbalance is the closing balance of the day before @FromDate.
+CREATE PROCEDURE vstlspCalc_Avg_Bal @FromAcno numeric(18,0), @ToAcno numeric(18,0), @FromDate datetime,
+  @ToDate datetime, @BaseCurrency varchar(10), @TmpTableName varchar(100), @Branchcode int, @Basetype int
+AS
+BEGIN
+  DECLARE @Day datetime, @Days int, @Sql varchar(1000)
+  CREATE TABLE #AvgBalDays (BalDate datetime)
+  SELECT @Day = DATEADD(d, -1, @FromDate)
+  WHILE @Day <= @ToDate
+  BEGIN
+    INSERT INTO #AvgBalDays (BalDate) VALUES (@Day)
+    SELECT @Day = DATEADD(d, 1, @Day)
+  END
+  SELECT @Days = DATEDIFF(d, @FromDate, @ToDate) + 1
+  SELECT a.Acno, d.BalDate,
+    ISNULL((SELECT TOP 1 b.ClosingBalance FROM Balances b WHERE b.Acno = a.Acno AND b.TrnDate <= d.BalDate ORDER BY b.TrnDate DESC),
+      ISNULL((SELECT TOP 1 b.OpeningBalance FROM Balances b WHERE b.Acno = a.Acno AND b.TrnDate > d.BalDate ORDER BY b.TrnDate),
+        ISNULL(m.ClearBalance, 0))) AS DayBalance
+  INTO #AvgBalDayBal
+  FROM Accounts a INNER JOIN AccountMaster m ON m.Acno = a.Acno, #AvgBalDays d
+  WHERE a.Acno BETWEEN @FromAcno AND @ToAcno AND a.CurrencyCode = @BaseCurrency AND a.BranchCode = @Branchcode
+    AND (@Basetype = 0 OR a.BaseType = @Basetype)
+  CREATE TABLE #AvgBal (alphacode varchar(10), branchcode int, acno numeric(18,0), customernumber int,
+    name varchar(100), currencycode varchar(10), openingbalance money, clearbalance money, avgbalance money,
+    grpid int, grpdescr varchar(100))
+  INSERT INTO #AvgBal (alphacode, branchcode, acno, customernumber, name, currencycode, openingbalance,
+    clearbalance, avgbalance, grpid, grpdescr)
+  SELECT br.AlphaCode, a.BranchCode, a.Acno, a.CustomerNumber, a.Name, a.CurrencyCode,
+    (SELECT o.DayBalance FROM #AvgBalDayBal o WHERE o.Acno = a.Acno AND o.BalDate < @FromDate),
+    ISNULL(m.ClearBalance, 0),
+    ROUND((SELECT SUM(s.DayBalance) FROM #AvgBalDayBal s WHERE s.Acno = a.Acno AND s.BalDate >= @FromDate) / @Days, 2),
+    0, ''
+  FROM Accounts a INNER JOIN AccountMaster m ON m.Acno = a.Acno
+    LEFT OUTER JOIN BranchMaster br ON br.Code = a.BranchCode
+  WHERE a.Acno BETWEEN @FromAcno AND @ToAcno AND a.CurrencyCode = @BaseCurrency AND a.BranchCode = @Branchcode
+    AND (@Basetype = 0 OR a.BaseType = @Basetype)
+  SELECT @Sql = 'SELECT * INTO ' + @TmpTableName + ' FROM #AvgBal'
+  EXEC(@Sql)
+  DROP TABLE #AvgBalDayBal
+  DROP TABLE #AvgBalDays
+  DROP TABLE #AvgBal
+  RETURN 0
+END
+GO
