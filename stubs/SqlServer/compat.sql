@@ -108,6 +108,8 @@ CREATE OR REPLACE FUNCTION datepart(p text, d timestamp) RETURNS integer LANGUAG
     WHEN 'millisecond' THEN floor(extract(milliseconds FROM d)) % 1000 ELSE extract(day FROM d) END)::integer $$;
 CREATE OR REPLACE FUNCTION datename(p text, d timestamp) RETURNS text LANGUAGE sql IMMUTABLE AS $$
   SELECT CASE lower(p) WHEN 'month' THEN to_char(d, 'FMMonth') WHEN 'weekday' THEN to_char(d, 'FMDay') ELSE datepart(p, d)::text END $$;
+-- a date given as a string (DATENAME(month, cast(m as varchar) + '/01/2008')) is read as the server reads dates
+CREATE OR REPLACE FUNCTION datename(p text, d text) RETURNS text LANGUAGE sql STABLE AS 'SELECT datename(p, d::timestamp)';
 
 -- CONVERT(varchar, x, style)
 CREATE OR REPLACE FUNCTION tsql_convert(d timestamp, style integer) RETURNS text LANGUAGE sql IMMUTABLE AS $$
