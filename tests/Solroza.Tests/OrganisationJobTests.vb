@@ -160,8 +160,8 @@ Public Class OrganisationJobTests
         Assert.Equal(phone, branchBack.Phone1)
         Assert.Equal(region, branchBack.RegionCode)
         Dim log As DataTable = New bChangeHistory().GetChangeHistory(2, "20", 0, 0, #12/14/2026#, #12/14/2026#, 1, 3)
-        Dim change As DataRow = log.Select("NewValue = '" & phone & "'").Last()
-        Assert.Equal(oldPhone, change("OldValue").ToString())
+        ' (The log holds the day's earlier runs too, in no order within the day: the change is the one from the old phone.)
+        Dim change As DataRow = log.Select("NewValue = '" & phone & "' AND ISNULL(OldValue, '') = '" & oldPhone & "'").Last()
         Assert.Equal("admin", change("Supervisor"))
 
         For Each d In {New With {.Descr = "CASH"}, New With {.Descr = "LOANS"}}
