@@ -1103,3 +1103,31 @@ CREATE TABLE LoanGuaranteeMast (
   PRIMARY KEY (Auto)
 )
 GO
+-- Statistics code lists dStatistics.TableName maps (GradeMst, Supplier, TransferReason), one row per code and
+-- language: the account credit grades (AccountCodes.CreditGrade; reports join GetSubQueryForLangDesc("GradeMaster")),
+-- the CPCS bill suppliers (CPCSBills.SupplierCode, clsReport4.GetCPCSReg) and the employment a KYC names
+-- (ClsReport2.GetCIBILData joins kd.EmployedIn).
+IF OBJECT_ID('GradeMaster') IS NULL
+CREATE TABLE GradeMaster (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+IF OBJECT_ID('Supplier') IS NULL
+CREATE TABLE Supplier (
+  Code int NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO
+IF OBJECT_ID('EmployedIn') IS NULL
+CREATE TABLE EmployedIn (
+  Code smallint NOT NULL,
+  Descr varchar(100),
+  LangId varchar(10) NOT NULL,
+  PRIMARY KEY (Code, LangId)
+)
+GO

@@ -342,3 +342,38 @@ CREATE TABLE FCurrencyDenomination (
   SrNo int
 )
 GO
+-- Mutilated notes a cashier receives or pays (bMutilatedCurrencyMaster; GetRecord selects by Auto or by the
+-- receiving/paying cashier, date and branch; saved through UpdateDataTable; clsReport4.GetMutilatedCurrency).
+IF OBJECT_ID('MutilatedCurrencyMaster') IS NULL
+CREATE TABLE MutilatedCurrencyMaster (
+  Auto int NOT NULL,
+  BranchCode int,
+  TrnDate datetime,
+  CashierRecAuto int,
+  CashierPayAuto int,
+  CurrencyCode varchar(10),
+  Amount money,
+  NoOfDenos int,
+  Name varchar(100),
+  IdentityNo varchar(50),
+  Add1 varchar(100),
+  Add2 varchar(100),
+  PinCode varchar(20),
+  City varchar(50),
+  Country varchar(50),
+  Particulars varchar(200),
+  Opr int,
+  PRIMARY KEY (Auto)
+)
+GO
+-- The notes of a mutilated currency entry (dMutilatedCurrencyDetails, MasterAuto = MutilatedCurrencyMaster.Auto).
+IF OBJECT_ID('MutilatedCurrencyDetails') IS NULL
+CREATE TABLE MutilatedCurrencyDetails (
+  Auto int NOT NULL,
+  MasterAuto int,
+  Denomination money,
+  SeriesNo varchar(50),
+  Explanation varchar(200),
+  PRIMARY KEY (Auto)
+)
+GO

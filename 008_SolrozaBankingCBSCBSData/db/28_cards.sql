@@ -1077,3 +1077,19 @@ CREATE TABLE GeneralEnquriyMessage (
   PRIMARY KEY (Auto)
 )
 GO
+-- Delivery channel parameters: the GL accounts, crossing, schedule type and commission patterns of drafts and
+-- pay orders the channels issue, one row (bDelChnlParameters saves it through UpdateDataTable;
+-- ClsReportHO.ShowDeliveryChallan lists it).
+IF OBJECT_ID('DelChnlParameters') IS NULL
+CREATE TABLE DelChnlParameters (
+  Auto int NOT NULL,
+  DDIssuAcno numeric(18,0),
+  DDCrossing smallint,
+  DDSchdType varchar(20),
+  DDCommPattern smallint,
+  POIssuAcNo numeric(18,0),
+  POCrossing smallint,
+  POCommPattern smallint,
+  PRIMARY KEY (Auto)
+)
+GO

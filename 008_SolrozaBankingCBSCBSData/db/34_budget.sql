@@ -629,3 +629,24 @@ CREATE TABLE GLPLStData (
   BranchCode varchar(10)
 )
 GO
+-- Print logs of the KYC form and of documents (dVoucherRePrintHistory.GetRecordPrintLog/AddRecordToPrintLog,
+-- numbered on AutoNo and saved through UpdateDataTable; clsReport5.GetKYCVoucherPrintHistoryReport).
+IF OBJECT_ID('KYCPrintHistory') IS NULL
+CREATE TABLE KYCPrintHistory (
+  AutoNo int NOT NULL,
+  AcNo numeric(18,0),
+  OprID int,
+  PrintDate datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
+IF OBJECT_ID('VoucherPrintHistory') IS NULL
+CREATE TABLE VoucherPrintHistory (
+  AutoNo int NOT NULL,
+  AcNo numeric(18,0),
+  OprID int,
+  FunctionID int,
+  PrintDate datetime,
+  PRIMARY KEY (AutoNo)
+)
+GO
