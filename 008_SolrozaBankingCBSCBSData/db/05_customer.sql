@@ -1380,3 +1380,10 @@ CREATE TABLE FPDelLog (
   PRIMARY KEY (Auto)
 )
 GO
+-- Member types of a society's members (Customer.MemberType; clsSociety.DCBLoanAcSystem joins it on Code).
+IF OBJECT_ID('MemberType') IS NULL
+CREATE TABLE MemberType (
+  Code smallint NOT NULL,
+  PRIMARY KEY (Code)
+)
+GO

@@ -1342,3 +1342,16 @@ CREATE TABLE LegacyBalance (
   PRIMARY KEY (Auto)
 )
 GO
+-- Guardians named on an account or on one of its deposits (bGuardian through dGuardian, saved through
+-- UpdateDataTable, GetRecord selects by branch and Auto; ClsReport1.getGuardian). Loads before 25_closure.sql's
+-- one-column stand-in of it.
+IF OBJECT_ID('Guardian') IS NULL
+CREATE TABLE Guardian (
+  Auto int NOT NULL,
+  BranchCode int NOT NULL,
+  Acno numeric(18,0),
+  Name varchar(100),
+  DepositNumber smallint,
+  PRIMARY KEY (BranchCode, Auto)
+)
+GO

@@ -368,3 +368,23 @@ CREATE TABLE HOInwardChqTrn (
   PRIMARY KEY (Auto)
 )
 GO
+-- Advance (post-dated) cheques entered against an account (RGAdvAreaCheque through dAdvancesCheques, saved through
+-- UpdateDataTable, GetRecord selects by account, date and cheque number; ClsReport2.GetAdvanceChequeList).
+-- Loads before 25_closure.sql's one-column stand-in of it.
+IF OBJECT_ID('AdvanceCheques') IS NULL
+CREATE TABLE AdvanceCheques (
+  BranchCode int,
+  Acno numeric(18,0) NOT NULL,
+  TrnDate datetime NOT NULL,
+  ChequeNo int NOT NULL,
+  Amount money,
+  ClgBankCode int,
+  ClgBranchCode int,
+  TrnType smallint,
+  Status smallint,
+  Remarks varchar(200),
+  DebitAccount numeric(18,0),
+  ClearingType smallint,
+  PRIMARY KEY (Acno, TrnDate, ChequeNo)
+)
+GO

@@ -429,3 +429,34 @@ CREATE TABLE JPSGiftDetails (
   Status smallint
 )
 GO
+-- Overdraft limits activated against term deposits, in batches (bFDODActivation through dFDODActivationTable,
+-- numbered BatchID/SerialNo and saved through UpdateDataTable; clsReport4.GetFDODActivation, clsReport5,
+-- clsReport1). Loads before 25_closure.sql's one-column stand-in of it.
+IF OBJECT_ID('FDODActivation') IS NULL
+CREATE TABLE FDODActivation (
+  BatchID int NOT NULL,
+  SerialNo int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  CustNo int,
+  BankCrLineNo int,
+  LimitNo smallint,
+  DepAcno numeric(18,0),
+  DepositNo smallint,
+  DepAmount money,
+  Amount money,
+  ActivateAmt money,
+  ActivationDate datetime,
+  LimitEffectiveDate datetime,
+  IntRate decimal(9,4),
+  FDODIntRate decimal(9,4),
+  IntTypeInd smallint,
+  FDODInd smallint,
+  Margin decimal(9,4),
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (BatchID, SerialNo)
+)
+GO

@@ -952,3 +952,34 @@ CREATE TABLE LimitApproval (
   Status smallint
 )
 GO
+-- Documents received against a limit's security (bDocumentReceiveMaster through dDocumentReceiveMaster, numbered on
+-- Auto and saved through UpdateDataTable; ClsReport1.GetDocumentReg, clsVELTAZOReport's document registers).
+-- Loads before 25_closure.sql's one-column stand-in of it.
+IF OBJECT_ID('DocumentReceiveMaster') IS NULL
+CREATE TABLE DocumentReceiveMaster (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  BranchCode int,
+  LimitNo smallint,
+  SecurityNature smallint,
+  SecurityId int,
+  DocumentCode int,
+  Date1 datetime,
+  Date2 datetime,
+  Number1 varchar(50),
+  Number2 varchar(50),
+  Quantity1 int,
+  Quantity2 int,
+  UnitsofMeasure1 varchar(20),
+  UnitsofMeasure2 varchar(20),
+  Amount1 money,
+  Amount2 money,
+  Reason varchar(200),
+  EntryDate datetime,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

@@ -1048,3 +1048,32 @@ CREATE TABLE LCAmendment (
   PRIMARY KEY (LCNo, AmendNo)
 )
 GO
+-- Limits a bill account holds per buyer, with the LC each limit rests on (bBuyerLimit through dBuyerLimit,
+-- saved through UpdateDataTable, GetRecord selects by branch, account, buyer and limit number; OBC.BuyerLimitNo;
+-- ClsReport1.getBuyerLimit, GetBuyerLCWiseRep). Loads before 25_closure.sql's one-column stand-in of it.
+IF OBJECT_ID('BuyerLimit') IS NULL
+CREATE TABLE BuyerLimit (
+  BranchCode int NOT NULL,
+  Acno numeric(18,0) NOT NULL,
+  BuyerCode int NOT NULL,
+  Limitno int NOT NULL,
+  BuyerLimit money,
+  TotalLimit money,
+  UnUsedLimit money,
+  TotalUnUsedLimit money,
+  BankName varchar(100),
+  BranchName varchar(100),
+  LCNo varchar(30),
+  LCDate datetime,
+  LCAmount money,
+  LCRenewalDate datetime,
+  LCreferenceNo varchar(30),
+  LCType smallint,
+  Remarks varchar(200),
+  Operator int,
+  Supervisor int,
+  Status smallint,
+  IsAuthorised smallint,
+  PRIMARY KEY (BranchCode, Acno, BuyerCode, Limitno)
+)
+GO

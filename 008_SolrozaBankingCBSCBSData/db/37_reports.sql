@@ -247,3 +247,49 @@ CREATE TABLE LCTRExcludeAcNo (
   AcNo numeric(18,0)
 )
 GO
+-- Government certificates (NSC, KVP) held as security for a loan, as the security registers read them
+-- (clsSociety.DCBGovtCertSecurityReport, DCBSecurityWiseDetailReport, clsReport4, dPRTProcess, dDCBTdStatement,
+-- clsVELTAZOReport).
+IF OBJECT_ID('GovtCertSecurity') IS NULL
+CREATE TABLE GovtCertSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  SecDescr varchar(100),
+  Type smallint,
+  RegistrationNo varchar(50),
+  PostOfficeName varchar(100),
+  CertNo varchar(50),
+  CertificateNo varchar(50),
+  CertiFrom varchar(50),
+  CertiTo varchar(50),
+  InterestRate decimal(9,4),
+  Amount money,
+  SecurityValue money,
+  MaturityAmount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  Status smallint
+)
+GO
+-- Insurance policies held as security for a loan (clsSociety.DCBSecurityWiseDetailReport's insurance subreport).
+IF OBJECT_ID('InsuranceSecurity') IS NULL
+CREATE TABLE InsuranceSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  Insurancetype smallint,
+  CompanyName varchar(100),
+  PolicyNumber varchar(50),
+  PolicyAmount money,
+  Installment money,
+  Frequency smallint,
+  PolicyDate datetime,
+  MaturityDate datetime,
+  SecurityValue money,
+  AsOnDateValue money,
+  AreaName varchar(100),
+  City varchar(50),
+  Pin varchar(10)
+)
+GO
