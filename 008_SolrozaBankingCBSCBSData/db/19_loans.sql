@@ -994,3 +994,21 @@ CREATE TABLE LoanPreCloserPara (
   PRIMARY KEY (AcType, CurrencyCode, FromMonth)
 )
 GO
+-- The columns bLoanRebate writes into LoanRebate (saved through dLoanRebate's UpdateDataTable) that its CREATE
+-- lacks; clsReport4.GetLoanRebateAppReport lists them.
+ALTER TABLE LoanRebate ADD AcName varchar(100)
+GO
+ALTER TABLE LoanRebate ADD InterestAmount money
+GO
+ALTER TABLE LoanRebate ADD RebateAmount money
+GO
+ALTER TABLE LoanRebate ADD RebateForInst int
+GO
+ALTER TABLE LoanRebate ADD ODueInst int
+GO
+ALTER TABLE LoanRebate ADD PeriodFrom datetime
+GO
+ALTER TABLE LoanRebate ADD PeriodTo datetime
+GO
+ALTER TABLE LoanRebate ADD Opr int
+GO

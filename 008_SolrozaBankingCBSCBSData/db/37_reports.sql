@@ -293,3 +293,33 @@ CREATE TABLE InsuranceSecurity (
   Pin varchar(10)
 )
 GO
+-- Columns report functions read that their tables lacked (issue 48's sweep): the appointment list's next due date,
+-- priority and overdue amount (clsReport3.GetAppointmentList, over the three assignment lists), the Aadhaar inward
+-- batch's entry date (clsReport3.GetAadhaarPaymentReport), the alert's sent status (clsReport3/5's SMS reports), the
+-- salary bag payment's paying branch and supervisor (clsReport4.GetSalaryBagEmpDtl), the slip booking's cheque number
+-- and particulars (clsReport4.GetSlipBookingTransData), the repayment schedule's extended flag
+-- (clsReport5.GetDrawalWiseRePaymentSchedule), the nominee's flag and modification time (ClsReport1.getNominees),
+-- the capital note issue's supervisor (clsReport4.GetCapitalIssue) and the ECS file line's destination holder, sort
+-- code and user fields that bECSRBIFileDtl writes (clsReport5.GetECSReport).
+ALTER TABLE AssignmentListCaller ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AssignmentListFieldOfficer ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AssignmentListCollector ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AadhaarInwardHeader ADD EntryDate datetime
+GO
+ALTER TABLE Alerts ADD SentStatus smallint
+GO
+ALTER TABLE SalaryBagEmpTransactions ADD PaidFromBranch int, Supervisor int
+GO
+ALTER TABLE ClearingSlipBooking ADD ChequeNumber int, Particulars varchar(200)
+GO
+ALTER TABLE LoanRepaymentsSchedule ADD Extended smallint
+GO
+ALTER TABLE Nominees ADD Flag smallint, ModifiedOn datetime
+GO
+ALTER TABLE CapitalNoteIssue ADD Spr int
+GO
+ALTER TABLE ECSRBIFileDtl ADD DestAcHolder varchar(100), DestSortCode varchar(20), UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50)
+GO
