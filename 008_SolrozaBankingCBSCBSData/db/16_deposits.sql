@@ -460,3 +460,52 @@ CREATE TABLE FDODActivation (
   PRIMARY KEY (BatchID, SerialNo)
 )
 GO
+-- Where a deposit's interest or maturity value is paid (bInterestPaymentDetail through dInterestPaymentDetail,
+-- saved through UpdateDataTable, GetRecord selects by Auto; the FD interest registers join it on account and
+-- deposit number). Loads before 25_closure.sql's one-column stand-in of it.
+IF OBJECT_ID('InterestPaymentDetail') IS NULL
+CREATE TABLE InterestPaymentDetail (
+  Auto int NOT NULL,
+  BranchCode int,
+  Acno numeric(18,0),
+  DepositNumber smallint,
+  PayToAcno numeric(18,0),
+  PayToName varchar(100),
+  SubBank smallint,
+  RemitBranchCode varchar(20),
+  SubTrnCode varchar(10),
+  ScheduleType varchar(10),
+  CommissionType smallint,
+  ExchangeType smallint,
+  AuthoSign1 varchar(50),
+  AuthoSign2 varchar(50),
+  CrDrInd smallint,
+  Percentage decimal(9,4),
+  IntMat smallint,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO
+-- Interest cheques issued ahead for a deposit (bForwardIntChq through dForwardIntChq, numbered on Auto and saved
+-- through UpdateDataTable; clsReport4.GetAdvanceInterestChequeQuery). Loads before 25_closure.sql's one-column
+-- stand-in of it.
+IF OBJECT_ID('ForwardIntChq') IS NULL
+CREATE TABLE ForwardIntChq (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  DepositNo smallint,
+  ChqGLAcNo numeric(18,0),
+  ChequeNo int,
+  ChequeDate datetime,
+  ChequeAmount money,
+  PrintDate datetime,
+  IssueOperator int,
+  IssueSupervisor int,
+  IsIssueAuthorised smallint,
+  PaidDate datetime,
+  PaidOperator int,
+  PaidSupervisor int,
+  Status smallint,
+  PRIMARY KEY (Auto)
+)
+GO

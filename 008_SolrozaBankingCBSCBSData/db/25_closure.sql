@@ -278,3 +278,12 @@ CREATE TABLE LoanCRMDetail (
   FirstInstDate datetime
 )
 GO
+-- Solvency certificates issued for an account (bSolvencyCertificate through dSolvencyCertificate, numbered on Auto
+-- and saved through UpdateDataTable; clsReport5.GetNonFundBusiness counts them by CertificateDate): the columns
+-- the one-column stand-in above lacks, and its key.
+ALTER TABLE SolvencyCertificate ADD Auto int NOT NULL, BranchCode int, CertificateDate datetime, Remarks varchar(200),
+  SignedBy int, Designation varchar(100), Charges money, ChargesPattern varchar(20), Operator int, Supervisor int,
+  Status smallint, IsAuthorised smallint, EntryNode smallint, AuthoriseNode smallint
+GO
+ALTER TABLE SolvencyCertificate ADD PRIMARY KEY (Auto)
+GO
