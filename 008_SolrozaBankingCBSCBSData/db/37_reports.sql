@@ -323,3 +323,19 @@ ALTER TABLE CapitalNoteIssue ADD Spr int
 GO
 ALTER TABLE ECSRBIFileDtl ADD DestAcHolder varchar(100), DestSortCode varchar(20), UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50)
 GO
+-- More columns report functions read that their tables lacked: the bond register's bond columns over
+-- ShareStockSecurity (clsVELTAZOReport.GetDCBBondRegister), the gold loan due-date register's member and unit counts
+-- over LimitAccount (clsSociety.GetDCBGoldLoanDueDateRegister), the account-type map's base type and alpha code
+-- (clsSociety.GetLoanTypeHeader, GetDCBStatInRespectofAdvRecoveries), the enquiry's entry date
+-- (ClsReportHO.GetGeneralEnquriyStatus) and the slab interest line's period end (clsReport5.GetFDInterestCalc).
+ALTER TABLE ShareStockSecurity ADD BondNo varchar(30), BondDate datetime, BondSancDt datetime, BondEffDate datetime,
+  BondExpDt datetime, Amount money, SanctionDate datetime, ShareType smallint, Operator int, Supervisor int, Status smallint
+GO
+ALTER TABLE LimitAccount ADD NoofMember int, NoofUnit int
+GO
+ALTER TABLE AcTypeMap ADD BaseType smallint, AlphaCode varchar(10)
+GO
+ALTER TABLE GeneralEnquriyMessage ADD EntryDate datetime
+GO
+ALTER TABLE TDSlabWiseIntCalc ADD ToDate datetime
+GO
