@@ -339,3 +339,10 @@ ALTER TABLE GeneralEnquriyMessage ADD EntryDate datetime
 GO
 ALTER TABLE TDSlabWiseIntCalc ADD ToDate datetime
 GO
+-- The security nature's display and regulatory codes and regulatory description the advances reports read
+-- (clsReport4.CIBReport through GetSubQueryForLang1, clsReport4.43's sector-wise statements), and the applied
+-- interest line's flag dIntAdvice's advices read (ClsReportHO.GetInterestBrWise).
+ALTER TABLE SecurityNature ADD DisplayCode varchar(20), RegDispCode varchar(20), RegDescr varchar(100)
+GO
+ALTER TABLE IntAppliedDetails ADD IsODAfterApply smallint
+GO
