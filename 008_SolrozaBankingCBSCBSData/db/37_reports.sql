@@ -247,3 +247,102 @@ CREATE TABLE LCTRExcludeAcNo (
   AcNo numeric(18,0)
 )
 GO
+-- Government certificates (NSC, KVP) held as security for a loan, as the security registers read them
+-- (clsSociety.DCBGovtCertSecurityReport, DCBSecurityWiseDetailReport, clsReport4, dPRTProcess, dDCBTdStatement,
+-- clsVELTAZOReport).
+IF OBJECT_ID('GovtCertSecurity') IS NULL
+CREATE TABLE GovtCertSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  SecDescr varchar(100),
+  Type smallint,
+  RegistrationNo varchar(50),
+  PostOfficeName varchar(100),
+  CertNo varchar(50),
+  CertificateNo varchar(50),
+  CertiFrom varchar(50),
+  CertiTo varchar(50),
+  InterestRate decimal(9,4),
+  Amount money,
+  SecurityValue money,
+  MaturityAmount money,
+  DepositDate datetime,
+  MaturityDate datetime,
+  Status smallint
+)
+GO
+-- Insurance policies held as security for a loan (clsSociety.DCBSecurityWiseDetailReport's insurance subreport).
+IF OBJECT_ID('InsuranceSecurity') IS NULL
+CREATE TABLE InsuranceSecurity (
+  Acno numeric(18,0),
+  LimitNumber smallint,
+  SerialNumber int,
+  Insurancetype smallint,
+  CompanyName varchar(100),
+  PolicyNumber varchar(50),
+  PolicyAmount money,
+  Installment money,
+  Frequency smallint,
+  PolicyDate datetime,
+  MaturityDate datetime,
+  SecurityValue money,
+  AsOnDateValue money,
+  AreaName varchar(100),
+  City varchar(50),
+  Pin varchar(10)
+)
+GO
+-- Columns report functions read that their tables lacked (issue 48's sweep): the appointment list's next due date,
+-- priority and overdue amount (clsReport3.GetAppointmentList, over the three assignment lists), the Aadhaar inward
+-- batch's entry date (clsReport3.GetAadhaarPaymentReport), the alert's sent status (clsReport3/5's SMS reports), the
+-- salary bag payment's paying branch and supervisor (clsReport4.GetSalaryBagEmpDtl), the slip booking's cheque number
+-- and particulars (clsReport4.GetSlipBookingTransData), the repayment schedule's extended flag
+-- (clsReport5.GetDrawalWiseRePaymentSchedule), the nominee's flag and modification time (ClsReport1.getNominees),
+-- the capital note issue's supervisor (clsReport4.GetCapitalIssue) and the ECS file line's destination holder, sort
+-- code and user fields that bECSRBIFileDtl writes (clsReport5.GetECSReport).
+ALTER TABLE AssignmentListCaller ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AssignmentListFieldOfficer ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AssignmentListCollector ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
+GO
+ALTER TABLE AadhaarInwardHeader ADD EntryDate datetime
+GO
+ALTER TABLE Alerts ADD SentStatus smallint
+GO
+ALTER TABLE SalaryBagEmpTransactions ADD PaidFromBranch int, Supervisor int
+GO
+ALTER TABLE ClearingSlipBooking ADD ChequeNumber int, Particulars varchar(200)
+GO
+ALTER TABLE LoanRepaymentsSchedule ADD Extended smallint
+GO
+ALTER TABLE Nominees ADD Flag smallint, ModifiedOn datetime
+GO
+ALTER TABLE CapitalNoteIssue ADD Spr int
+GO
+ALTER TABLE ECSRBIFileDtl ADD DestAcHolder varchar(100), DestSortCode varchar(20), UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50)
+GO
+-- More columns report functions read that their tables lacked: the bond register's bond columns over
+-- ShareStockSecurity (clsVELTAZOReport.GetDCBBondRegister), the gold loan due-date register's member and unit counts
+-- over LimitAccount (clsSociety.GetDCBGoldLoanDueDateRegister), the account-type map's base type and alpha code
+-- (clsSociety.GetLoanTypeHeader, GetDCBStatInRespectofAdvRecoveries), the enquiry's entry date
+-- (ClsReportHO.GetGeneralEnquriyStatus) and the slab interest line's period end (clsReport5.GetFDInterestCalc).
+ALTER TABLE ShareStockSecurity ADD BondNo varchar(30), BondDate datetime, BondSancDt datetime, BondEffDate datetime,
+  BondExpDt datetime, Amount money, SanctionDate datetime, ShareType smallint, Operator int, Supervisor int, Status smallint
+GO
+ALTER TABLE LimitAccount ADD NoofMember int, NoofUnit int
+GO
+ALTER TABLE AcTypeMap ADD BaseType smallint, AlphaCode varchar(10)
+GO
+ALTER TABLE GeneralEnquriyMessage ADD EntryDate datetime
+GO
+ALTER TABLE TDSlabWiseIntCalc ADD ToDate datetime
+GO
+-- The security nature's display and regulatory codes and regulatory description the advances reports read
+-- (clsReport4.CIBReport through GetSubQueryForLang1, clsReport4.43's sector-wise statements), and the applied
+-- interest line's flag dIntAdvice's advices read (ClsReportHO.GetInterestBrWise).
+ALTER TABLE SecurityNature ADD DisplayCode varchar(20), RegDispCode varchar(20), RegDescr varchar(100)
+GO
+ALTER TABLE IntAppliedDetails ADD IsODAfterApply smallint
+GO
