@@ -51,7 +51,9 @@ Public Class ChequeJobTests
         Dim stock As DataTable = New bChequeBookStockTrnBr().GetAvailableSeriesForIssue(1001, 25, 0, "INR")
         Assert.Single(stock.Select("series='" & Series & "'"))
 
-        ' The first book goes to a new SB account, marked by the maker and passed by a checker.
+        ' The first book goes to a new SB account, marked by the maker and passed by a checker (its charge
+        ' head is found by the branch's grade, which SetPassingLimit gives the branch).
+        SetPassingLimit(9, 100000D)
         ChequeBooksForSb()
         Dim custNo As Integer = NewCustomer(1001, "MEERA NAIR")
         Dim acno As Double = OpenAccountAt(1001, "MEERA NAIR", 10, custNo, supervisor)
@@ -72,7 +74,6 @@ Public Class ChequeJobTests
         ' Leaf 1 paid by a transfer withdrawal that quotes it (J07: the account is funded from a GL head
         ' first, each batch passed), leaf 2 stopped; a number outside the book is not found.
         CreatePostingProcedures()
-        SetPassingLimit(9, 100000D)
         OpenHead(Head, "J10 CHEQUE PAYMENTS")
         Transfer(Head, acno, 1000D, 0)
         Transfer(acno, Head, 400D, start)
