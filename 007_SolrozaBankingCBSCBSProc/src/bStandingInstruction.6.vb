@@ -94,7 +94,7 @@ Partial Public Class bStandingInstruction
                     If New dLoanRepaymentsSchedule().GetTotalPendingInst(oRow("CreditAcno"), ThisDate) = 0 Then GoTo EndLoop
                 End If
 
-                ' A debit from Borrowings must be scheme nature "D", deposit number 1 and not
+                ' A debit from a deposit must be scheme nature "D", deposit number 1 and not
                 ' closed. If the deposit is lien-marked, the lien list must also hold a row for
                 ' this SI's credit account.
                 If drbase = EnumClass.BaseTypeEnum.Deposit Then
@@ -236,7 +236,7 @@ Partial Public Class bStandingInstruction
                                 Case EnumDebitTo.Account, EnumDebitTo.IIFTSB
                                     ' This comparison depends on the numeric order of
                                     ' BaseTypeEnum. Every base type numbered at or below
-                                    ' Borrowings is loaded through Accounts here, so reordering
+                                    ' Deposit (6) is loaded through Accounts here, so reordering
                                     ' the enum changes this routing.
                                     If Crbase <= EnumClass.BaseTypeEnum.Deposit Then
                                         '   Get the Deposit Number
