@@ -192,8 +192,7 @@ Partial Public Module Rewrite
             i += 1
         End While
         LikeAndBlank(l, inSet)
-        Dim oj As Predicate(Of Tok) = Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")
-        If l.Exists(Function(t) oj(t) OrElse t.K = TT.G AndAlso t.Kids.Exists(oj)) Then OldJoins(l)
+        If HasOldJoin(l) Then OldJoins(l)
     End Sub
 
     ''' <summary>(SELECT ',' + x FROM .. ORDER BY .. FOR XML PATH('')) -> (SELECT string_agg(',' + x, '' ORDER BY ..) FROM ..)</summary>

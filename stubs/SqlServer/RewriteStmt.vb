@@ -211,14 +211,22 @@ Partial Public Module Rewrite
         End While
     End Sub
 
+    Private Function IsOldJoin(ByVal t As Tok) As Boolean
+        Return t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")
+    End Function
+
+    ''' <summary>An old outer join (*=, =*) in l, or in a bracketed term of l.</summary>
+    Friend Function HasOldJoin(ByVal l As List(Of Tok)) As Boolean
+        Return l.Exists(Function(t) IsOldJoin(t) OrElse t.K = TT.G AndAlso t.Kids.Exists(AddressOf IsOldJoin))
+    End Function
+
     ''' <summary>OldJoins for the SELECT in l(s) .. l(u - 1); returns where that SELECT now ends.</summary>
     Private Function OldJoinsAt(ByVal l As List(Of Tok), ByVal s As Integer, ByVal u As Integer) As Integer
         Dim f = Find(l, s, "FROM"), w = Find(l, s, "WHERE")
         If f < 0 OrElse w < f OrElse w >= u Then Return u
         Dim e = w + 1
         While e < l.Count AndAlso Not l(e).Is("GROUP", "HAVING", "ORDER", "UNION", "EXCEPT", "INTERSECT", "FOR", "OPTION") AndAlso Not (l(e).K = TT.R AndAlso l(e).U.StartsWith("LIMIT")) : e += 1 : End While
-        Dim oj As Predicate(Of Tok) = Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*")
-        If Not l.GetRange(w, e - w).Exists(Function(t) oj(t) OrElse t.K = TT.G AndAlso t.Kids.Exists(oj)) Then Return u
+        If Not HasOldJoin(l.GetRange(w, e - w)) Then Return u
         ' the WHERE's AND terms
         Dim terms As New List(Of List(Of Tok)) From {New List(Of Tok)}
         Dim betw = False
@@ -234,10 +242,10 @@ Partial Public Module Rewrite
         Dim rest As New List(Of List(Of Tok))
         For n = 0 To terms.Count - 1
             ' (a.x *= b.y): the term in brackets
-            If terms(n).Count = 1 AndAlso terms(n)(0).K = TT.G AndAlso terms(n)(0).Kids.Exists(oj) AndAlso Not terms(n)(0).Kids.Exists(Function(t) t.Is("AND", "OR")) Then terms(n) = terms(n)(0).Kids
+            If terms(n).Count = 1 AndAlso terms(n)(0).K = TT.G AndAlso terms(n)(0).Kids.Exists(AddressOf IsOldJoin) AndAlso Not terms(n)(0).Kids.Exists(Function(t) t.Is("AND", "OR")) Then terms(n) = terms(n)(0).Kids
         Next
         For Each tm In terms
-            Dim op = tm.FindIndex(Function(t) t.K = TT.O AndAlso (t.T = "*=" OrElse t.T = "=*"))
+            Dim op = tm.FindIndex(AddressOf IsOldJoin)
             If op <= 0 Then rest.Add(tm) : Continue For
             Dim inner = If(tm(op).T = "*=", tm.GetRange(op + 1, tm.Count - op - 1), tm.GetRange(0, op))
             Dim q = If(inner.Count >= 3 AndAlso inner(1).T = ".", inner(0).T.ToLowerInvariant(), "")
