@@ -76,7 +76,7 @@ Public Class TdsJobTests
         Assert.Equal({"3|12000.0000| Interest Receive ", "6|1200.0000| TDS Deduction "}, Vouchers(small))
         Assert.Equal({"3|12000.0000| Interest Receive "}, Vouchers(fd))
         ' (The run also applies a year again on the deposits earlier runs of this test left.)
-        Dim applied As DataTable = Rows("select crdr, sum(amount) from dailytransactions where auto > " & last & " and acno in (select acno from accounts where actype = " & DepositType & ") group by crdr")
+        Dim applied As DataTable = Rows("select crdr, sum(amount) from dailytransactions where branchcode = " & Br & " and auto > " & last & " and acno in (select acno from accounts where actype = " & DepositType & ") group by crdr")
         Dim credited As Decimal = CDec(applied.Select("crdr = 3")(0)(1)), tax As Decimal = CDec(applied.Select("crdr = 6")(0)(1))
         Assert.Equal({"6|" & credited.ToString("0.0000")}, Legs(PaidHead, last))
         Assert.Equal({"3|" & tax.ToString("0.0000")}, Legs(PaidHead + 1, last))
@@ -95,9 +95,9 @@ Public Class TdsJobTests
                 Select CInt(r(0)) & "|" & CDec(r(1)).ToString("0.0000") & "|" & CStr(r(2))).ToArray()
     End Function
 
-    ' The nonzero legs (nature|amount) a run after voucher 'last' posted to a head.
+    ' The nonzero legs (nature|amount) a run after the branch's voucher 'last' posted to a head.
     Private Shared Function Legs(ByVal head As Double, ByVal last As Integer) As String()
-        Return (From r As DataRow In Rows("select crdr, amount from dailytransactions where amount <> 0 and auto > " & last & " and acno = " & head).Rows
+        Return (From r As DataRow In Rows("select crdr, amount from dailytransactions where amount <> 0 and branchcode = " & Br & " and auto > " & last & " and acno = " & head).Rows
                 Select CInt(r(0)) & "|" & CDec(r(1)).ToString("0.0000")).ToArray()
     End Function
 
