@@ -205,6 +205,11 @@ Public Class ReturnsJobTests
         Assert.Equal(3S, bookBack.LinesPrinted)
         Assert.Equal(20S, bookBack.PassBookPages)
 
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J35 SALARIES PAYABLE")
+        OpenHead(CrHead, "J35 SALARY CLEARING")
+        SetPassingLimit(9, 100000D)
+
         ' The branch prints passbooks for SB: a transfer to her SB account (process over), once passed, is
         ' a line of its passbook, waiting to be printed.
         Dim sbBr As New bAccountTypeBr
@@ -212,9 +217,7 @@ Public Class ReturnsJobTests
         sbBr.Code = 10 : sbBr.BranchCode = 1001 : sbBr.CurrencyCode = "INR" : sbBr.PassbookPrintingAllow = 1
         sbBr.AddEdit = If(exists, EnumClass.AcAddEditEnum.Modify, EnumClass.AcAddEditEnum.Add) : sbBr.LastCorrectionOpr = 1 : sbBr.CorrectedNode = 3
         Assert.True(sbBr.InsertUpdateRecord(If(exists, EnumClass.DataUpdateEnum.Update, EnumClass.DataUpdateEnum.Insert)))
-        SetPassingLimit(9, 100000D, 1001)
         FirstEntryByTransfer()
-        OpenHead(DrHead, "J35 SALARIES PAYABLE")
         Dim sb As Double = OpenAccountAt(1001, "LATA IYER", 10, cust, Checker())
         TransferAt(1001, DrHead, sb, 450D, "J35 PASSBOOK")
         Dim lines = New bPassBook().GetRecordsForPassbook(sb, WorkingDate, True).Rows.Cast(Of DataRow).ToList()
@@ -222,10 +225,6 @@ Public Class ReturnsJobTests
 
         ' Three credits to a GL head in one transfer scroll, passed (as J07 posts them); the day's
         ' statement of the head runs its balance on by each credit.
-        CreatePostingProcedures()
-        OpenHead(DrHead, "J35 SALARIES PAYABLE")
-        OpenHead(CrHead, "J35 SALARY CLEARING")
-        SetPassingLimit(9, 100000D)
         Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 600D, "J35 SALARY")
         Assert.True(dr.IsValid(), dr.ErrorStr)
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
