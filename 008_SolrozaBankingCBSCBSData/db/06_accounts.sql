@@ -304,6 +304,33 @@ CREATE TABLE Signatories (
 )
 GO
 
+-- Signature and photo of a signatory, a customer, a user or another bank's employee on an account
+-- (bSignatures FillRs/FillProperties; dSignatures: where Auto = n, Auto = max(Auto)+1; Status 1 current,
+-- 9 replaced or rejected; Authorised 1 passed).
+CREATE TABLE Signatures (
+  BranchCode int,
+  Auto int NOT NULL,
+  CustNo int,
+  Acno numeric(18,0),
+  SignatoriesNo int,
+  UserID int,
+  Name varchar(100),
+  Sign image,
+  Photo image,
+  Operator int,
+  Supervisor int,
+  Authorised smallint,
+  NodeID smallint,
+  AuthorisedDateTime datetime,
+  Status smallint,
+  EntryTime datetime,
+  AuthoNode int,
+  PrevAuto int,
+  EmpCode varchar(20),
+  PRIMARY KEY (Auto)
+)
+GO
+
 -- Introducer of an account (dIntroducer: where acno = n).
 CREATE TABLE Introducer (
   BranchCode int,

@@ -197,8 +197,6 @@ IF OBJECT_ID('OffLineTransactions') IS NULL CREATE TABLE OffLineTransactions (Ac
 GO
 IF OBJECT_ID('QISTransaction') IS NULL CREATE TABLE QISTransaction (Acno numeric(18,0))
 GO
-IF OBJECT_ID('Signatures') IS NULL CREATE TABLE Signatures (Acno numeric(18,0))
-GO
 IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))

@@ -35,6 +35,37 @@ Public Class AccountJobTests
     End Sub
 
 
+    <Fact>
+    Public Sub AnAccountsSignatoryIsSavedWithSignAndPhotoAndPassed()
+        Client.Run(AddressOf SignatureScenario)
+    End Sub
+
+    ' The signatory screen: signatory 1 of an account with its signature and photo, saved by admin, passed
+    ' by the checker and read back; the same signatory saved again is refused as a duplicate.
+    Private Shared Sub SignatureScenario()
+        Dim ac As bAccounts = OpenSb(NewCustomer(1001, "NIKHIL SEN", customerType:=1), "NIKHIL SEN", 0)
+        Dim sign As Byte() = {71, 73, 70, 1}, photo As Byte() = {255, 216, 255, 2, 3}
+        Dim coll As New bSignaturesColl
+        coll.Add(1001, 0, ac.AcNo, 1, 0, "NIKHIL SEN", sign, photo, 1, Nothing, Nothing, Nothing, 3)
+        Assert.True(coll.Save(bSignaturesColl.eSignType.eSignatories))
+        Assert.Equal("", coll.ErrorStr)
+        Dim pass As New bSignatures
+        Assert.True(pass.PassSignatures(EnumClass.TransactionPassRejectEnum.Pass, ac.AcNo, 1, Checker(), 3), pass.strError)
+
+        Dim back As New bSignatures
+        Assert.True(back.GetRecordByAcNo(ac.AcNo, 1))
+        Assert.Equal(sign, CType(back.Sign, Byte()))
+        Assert.Equal(photo, CType(back.Photo, Byte()))
+        Assert.Equal("NIKHIL SEN", back.Name)
+        Assert.Equal(1S, back.Authorised)
+        Assert.Equal(bSignatures.eSignStatus.eCurrent, back.Status)
+
+        Dim again As New bSignaturesColl
+        again.Add(1001, 0, ac.AcNo, 1, 0, "NIKHIL SEN", sign, photo, 1)
+        Assert.True(again.Save(bSignaturesColl.eSignType.eSignatories))
+        Assert.Equal("Duplicate record NIKHIL SEN|", again.ErrorStr)
+    End Sub
+
     Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
