@@ -79,15 +79,6 @@ CREATE TABLE OBC (
   DiscountAuthorised tinyint
 )
 GO
-IF OBJECT_ID('ICC') IS NULL
-CREATE TABLE ICC (
-  BranchCode int,
-  ICCIndicator tinyint,
-  IsBookingAuthorised tinyint,
-  IsChqCanceled tinyint,
-  IsChqCanceledAuthorised tinyint
-)
-GO
 IF OBJECT_ID('IBC') IS NULL
 CREATE TABLE IBC (
   BranchCode int,
@@ -112,13 +103,6 @@ CREATE TABLE OCCOBCReceive (
   ChequeNumber int, ChequeDate datetime, ClearingType varchar(20), chequereference varchar(50), RealiseDate datetime,
   ReturnCharges money, ClgBankCode int, ClgBranchCode int, ReturnPostage money, isrealised tinyint, iscanceled tinyint,
   PRIMARY KEY (BranchCode, BatchNo, BillType, OccObcNo, ReceiveYear)
-)
-GO
-IF OBJECT_ID('ICCReceive') IS NULL
-CREATE TABLE ICCReceive (
-  BranchCode int,
-  BatchNo int,
-  ReceiveAuthorised tinyint
 )
 GO
 IF OBJECT_ID('RemitTransaction') IS NULL
