@@ -2254,11 +2254,12 @@ Public Class EnumClass
     End Enum
 
     Public Enum EnICCOperationType
+        ICCBooking = 1
+        ICCReturnEntry = 6
         Interbank_Return
         enuAuthorise
         enuIccRemmittancePending
         enuICCUnMarkRemitt
-        ICCBooking
         ICCBookingAuthorise
         ICCCancelled
         ReceiveEntry
@@ -2267,7 +2268,6 @@ Public Class EnumClass
         ReaziliseAuthorise
         ICCRemittanceEntry
         ICCRemittanceAuthorise
-        ICCReturnEntry
         ICCReturnAuthorise
         ICCRemittanceCancel
         ICCCanceledEntry
