@@ -1525,8 +1525,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum ChequeBookIndicatorEnum
-        Cancelled
-        gChqBookStopPayed
+        Cancelled = 9
     End Enum
 
     Public Enum ChequeBooksIndicator

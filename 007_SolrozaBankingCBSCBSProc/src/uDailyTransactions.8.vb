@@ -327,10 +327,10 @@ Partial Public Class uDailyTransactions
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0115") & "|"
                     IsValidChequeNumber = False
                 Else
-                    If ChequeBook.Indicator = ChequeBookIndicatorEnum.gChqBookStopPayed Then
+                    If ChequeBook.Indicator = ChequeBookIndicatorEnum.Cancelled Then
                         IsValidChequeNumber = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0116") & "|" & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0117") & "|"
-                        ' When the whole book is stop-paid, the function returns at once. The
+                        ' When the whole book is cancelled, the function returns at once. The
                         ' status of the single cheque and the duplicate check are skipped.
                         Exit Function
                     End If
