@@ -384,7 +384,9 @@ IF OBJECT_ID('OBC') IS NULL CREATE TABLE OBC (
 )
 GO
 
--- Inward bills for collection (bibc), one row a bill of a type, number and year at a branch.
+-- Inward bills for collection (bibc), one row a bill of a type, number and year at a branch. The lodgement
+-- writes no status: a new bill holds 0, as the entry list reads it (dAuthorisation: status null or < 1) and
+-- dIBC.GetRecord needs it (status not null and not 9).
 IF OBJECT_ID('IBC') IS NULL CREATE TABLE IBC (
   acceptancedate datetime,
   acceptoraddress1 varchar(200),
@@ -527,7 +529,7 @@ IF OBJECT_ID('IBC') IS NULL CREATE TABLE IBC (
   sbassbranch varchar(200),
   schedulealpha varchar(200),
   schedulenumber int,
-  status int,
+  status int NOT NULL DEFAULT 0,
   subpatternno varchar(200),
   supervisor int,
   transportname varchar(200),

@@ -205,7 +205,6 @@ Public Class BillsJobTests
             ' The screen checks the booking and saves it as a lodgement (bibc.FillRs writes the row only then).
             bill.OperationType = EnumClass.EnIBcOperationType.IbcIbcLodgement
             Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
-            ' Lodgement leaves the status empty, so dIBC.GetRecord (status not null) can't read it yet.
             Dim saved As DataTable = Rows("select billamount, ibcyear from ibc where branchcode = " & Br & " and ibctype = " &
                 control.Code & " and ibcnumber = " & bill.ibcnumber)
             Assert.Equal(1, saved.Rows.Count)
@@ -227,6 +226,34 @@ Public Class BillsJobTests
             .goodsvalue = amount, .billamount = amount, .transportname = "J22 TRANSPORT", .nodenumber = 3, .Operator_Renamed = 1, .yourreference = "REF" & CInt(amount),
             .draweename = "J22 DRAWEE", .acceptorname = "J22 DRAWEE", .recbank = 999999}
     End Function
+
+    <Fact>
+    Public Sub AnInwardBillIsLodgedAndItsBookingPassed()
+        Client.Run(AddressOf IbcPassScenario)
+    End Sub
+
+    ' An inward bill of 12000 lodged, then its booking passed by a second user: the bill reads back as
+    ' passed (isBookingAuthorised 1, status IBCBookSupAuth).
+    Private Shared Sub IbcPassScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim control As bBillsControl = BranchControl(OutwardControl(4, "J22I"))
+        Dim params As New bBankParameters
+        Assert.True(params.GetRecord())
+        Dim yr As Integer = Year(CDate(params.YearEndDate))
+        Dim bill As bibc = NewIbc(control, 12000D)
+        bill.OperationType = EnumClass.EnIBcOperationType.IbcIbcLodgement
+        Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bill.ErrorStr)
+        Dim pass As New bibc With {.OperationType = EnumClass.EnIBcOperationType.IbcSupervisorAuthorisation}
+        Assert.True(pass.GetRecord(Br, control.Code, bill.ibcnumber, yr), pass.ErrorStr)
+        Assert.Equal(0S, pass.isBookingAuthorised)
+        pass.Supervisor = 2
+        Assert.True(pass.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), pass.ErrorStr)
+        Dim passed As New bibc
+        Assert.True(passed.GetRecord(Br, control.Code, bill.ibcnumber, yr))
+        Assert.Equal(1S, passed.isBookingAuthorised)
+        Assert.Equal(EnumClass.IBCStatusEnum.IBCBookSupAuth, CType(passed.Status, EnumClass.IBCStatusEnum))
+        Assert.Equal(12000D, CDec(passed.billamount))
+    End Sub
 
     <Fact>
     Public Sub ALetterOfCreditIsOpenedWithItsContraEntries()
