@@ -65,7 +65,8 @@ Public Class BillsJobTests
                 .commincomeplac = IncomeHead, .postageincomeplac = IncomeHead, .miscincomeplac = IncomeHead, .negochgplac = IncomeHead,
                 .commpaidplac = IncomeHead, .postagepaidplac = IncomeHead, .miscpaidplac = IncomeHead, .interestrecplac = IncomeHead,
                 .odintrecvplac = IncomeHead, .chqreturnchrgplac = IncomeHead, .rebateexpplac = IncomeHead, .IntReceivable = IncomeHead,
-                .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead}
+                .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead,
+                .BCPOIssueGLAc = BillsHead, .SelfBrAdvGLAc = BillsHead, .SelfBrDDIssueGLAc = BillsHead}
             Assert.True(control.IsValid(), control.ErrorStr)
             Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.True(control.GetRecForBaseAndCallingCode(base, calling))
@@ -253,6 +254,48 @@ Public Class BillsJobTests
         Assert.Equal(1S, passed.isBookingAuthorised)
         Assert.Equal(EnumClass.IBCStatusEnum.IBCBookSupAuth, CType(passed.Status, EnumClass.IBCStatusEnum))
         Assert.Equal(12000D, CDec(passed.billamount))
+    End Sub
+
+    <Fact>
+    Public Sub AnInwardChequeForCollectionIsBookedAndPassed()
+        Client.Run(AddressOf IccScenario)
+    End Sub
+
+    ' A cheque of 4000 drawn on a customer of the branch, sent by another bank for collection (base type 7,
+    ' ICC), booked and passed by a second user: the drawer's account is debited and the bills head credited.
+    Private Shared Sub IccScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim control As bBillsControl = BranchControl(OutwardControl(7, "J22C"))
+        Dim params As New bBankParameters
+        Assert.True(params.GetRecord())
+        Dim yr As Integer = Year(CDate(params.YearEndDate))
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        Dim acno As Double = OpenAccountAt(Br, "J22 DRAWER FIVE")
+        TransferAt(Br, IncomeHead, acno, 10000D, "J22 DRAWER FUNDS")
+        Dim book As New bChequeBook With {.BranchCode = Br, .Acno = acno, .ChequeAlpha = "J", .ChequeNumber = 501, .Pages = 10,
+            .IssuedDate = WorkingDate, .IssuedOperator = 1, .IssuedSupervisor = 2, .Authorised = 1}
+        Assert.True(book.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), book.ErrorStr)
+
+        Dim icc As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBooking, .BranchCode = Br, .iccType = control.Code,
+            .BaseType = control.BaseType, .ICCDate = WorkingDate, .DraweeonOwnBranch = 1, .AccountNumber = acno, .chqddindicator = 2,
+            .chqddalpha = "J", .chqddnumber = "503", .chqdddate = WorkingDate, .CreditAmount = 4000D, .pay = "J22 PAYEE",
+            .bywhom = "J22 COURIER", .recbank = 999999, .sendbank = "J22 OTHER BANK", .nodenumber = 3, .Operator_Renamed = 1}
+        Assert.True(icc.IsValid(), icc.ErrorStr)
+        Assert.True(icc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), icc.ErrorStr)
+
+        Dim drawer As Decimal = Balance(acno), bills As Decimal = Balance(BillsHead, True)
+        Dim pass As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBookingAuthorise}
+        Assert.True(pass.GetRecord(Br, control.Code, icc.ICCNumber, yr), pass.ErrorStr)
+        Assert.Equal(0S, pass.isBookingAuthorised)
+        pass.Supervisor = 2
+        Assert.True(pass.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), pass.ErrorStr)
+        Dim passed As New bicc
+        Assert.True(passed.GetRecord(Br, control.Code, icc.ICCNumber, yr))
+        Assert.Equal(1S, passed.isBookingAuthorised)
+        Assert.Equal(4000D, passed.CreditAmount)
+        Assert.Equal(drawer - 4000D, Balance(acno))
+        Assert.Equal(bills + 4000D, Balance(BillsHead, True))
     End Sub
 
     <Fact>
