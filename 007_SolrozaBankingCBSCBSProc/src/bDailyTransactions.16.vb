@@ -271,8 +271,10 @@ Partial Public Class bDailyTransactions
 			' the system's other entries (OtherTransactions: the year end's PL init legs) and the bills'
 			' legs (SystemProcess: bBillsCommon.PostDailyTrans, the OBC realisation), a vault
 			' transfer's GL leg (BackOffice: bVaultTransactions.UpdateDailyTransactions), an IBIT
-			' entry's originating legs (CBSClearing: bIBITTransactions.GenerateVoucher) and an inward
-			' RTGS file's batch pair (ExceptionalTransfer: the web service's PostInwardFile); Modify takes
+			' entry's originating legs (CBSClearing: bIBITTransactions.GenerateVoucher), an inward
+			' RTGS file's batch pair (ExceptionalTransfer: the web service's PostInwardFile), a teller's
+			' counter entries not diverted for passing (BATCHSETTLEMENT: bCashierTransactions.
+			' UpdateDailyTransactions) and the teller GL leg (Slave: GenerateTellerAcEntry); Modify takes
 			' the unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
@@ -284,7 +286,8 @@ Partial Public Class bDailyTransactions
 				Or ((TrnProcessType = TransProcessEnum.TDIntApplication Or TrnProcessType = TransProcessEnum.TransferVoucher _
 					Or TrnProcessType = TransProcessEnum.OtherTransactions Or TrnProcessType = TransProcessEnum.SystemProcess _
 					Or TrnProcessType = TransProcessEnum.BackOffice Or TrnProcessType = TransProcessEnum.CBSClearing _
-					Or TrnProcessType = TransProcessEnum.ExceptionalTransfer) And mvarAuthorised = 1)) And mvarStatus = 0 Then
+					Or TrnProcessType = TransProcessEnum.ExceptionalTransfer Or TrnProcessType = TransProcessEnum.BATCHSETTLEMENT _
+					Or TrnProcessType = TransProcessEnum.Slave) And mvarAuthorised = 1)) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()

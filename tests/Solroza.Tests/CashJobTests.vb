@@ -111,8 +111,8 @@ Public Class CashJobTests
 
     ' J03: the teller takes 100 US dollars (cashier option 14, the conversion voucher filled with the
     ' rate) and pays out the 8300 rupees (option 15, the conversion settled); each leg posts a voucher
-    ' to its currency's nostro head. The teller voucher the bank parameters ask for is set for the
-    ' scenario and put back after it.
+    ' to its currency's nostro head, and the nostro and teller heads move. The teller voucher the bank
+    ' parameters ask for is set for the scenario and put back after it.
     Private Shared Sub ConversionScenario()
         CreatePostingProcedures()
         SetPassingLimit(9, 100000D)
@@ -147,6 +147,8 @@ Public Class CashJobTests
         Dim tellerVoucher As Short = bank.TellerGLAcEntryReqd
         bank.TellerGLAcEntryReqd = 1
         Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim heads As Double() = {UsdNostro, UsdTellerGL, InrNostro, TellerGL}
+        Dim was As Decimal() = heads.Select(Function(h) Balance(h, True)).ToArray()
         Try
             Dim take As bCashierTransactions = Counter(teller, terminal, 14, "USD", 100D)
             take.C100 = 1
@@ -177,6 +179,9 @@ Public Class CashJobTests
                 Assert.Equal(leg.Currency, v.CurrencyCode)
                 Assert.Equal(leg.Amount, v.Amount)
             Next
+            ' The legs, passed as they go in, move their heads: the dollar nostro credited and the dollar teller
+            ' head debited with the 100 taken, the rupee nostro debited and the rupee teller head credited with the 8300 paid.
+            Assert.Equal({was(0) + 100D, was(1) - 100D, was(2) - 8300D, was(3) + 8300D}, heads.Select(Function(h) Balance(h, True)).ToArray())
         Finally
             bank = New bBankParameters
             Assert.True(bank.GetRecord())
