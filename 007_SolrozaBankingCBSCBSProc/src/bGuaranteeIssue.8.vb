@@ -67,6 +67,9 @@ Partial Public Class bGuaranteeIssue
             With oTxn
                 '********************Account- Asset Account ( Debit )*********************
                 .TrnProcessType = 5
+                ' Posted at the pass (PassCancel, PassRetire), with the passing user as supervisor: every
+                ' voucher below goes in passed, as the other entries inserted with process type 5 do.
+                .Authorised = 1
                 .AcNo = oGtCtrl.AssetAcNo
                 .BranchCode = Me.BranchCode
                 .TrnDate = pOperative

@@ -316,6 +316,7 @@ Public Class BillsJobTests
 
         ' A guarantee of 100000 for 6 months with 10% margin from the SB account, entered and passed: the
         ' limit is used, the margin of 10000 recorded and the contra pair posted (Dr asset, Cr liability).
+        Dim heads0 As Decimal() = {Balance(BgAssetHead, True), Balance(BgLiabilityHead, True)}
         Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
             .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
             .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
@@ -342,8 +343,7 @@ Public Class BillsJobTests
         Assert.Equal(WorkingDate.AddMonths(9), CDate(ext.ExpiryDate))
         Assert.Equal(1S, ext.ExtendAuthorised)
 
-        ' Closed (retired) and passed: the limit is freed, the contra pair reversed (entered for passing) and the
-        ' guarantee account closed.
+        ' Closed (retired) and passed: the limit is freed, the contra pair reversed and the guarantee account closed.
         ext.Status = EnumClass.eGuaranteeStatus.Retired : ext.RetireDate = WorkingDate : ext.RetireReason = "WORK COMPLETED" : ext.RetireOperator = 1
         Assert.True(ext.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), ext.ErrorStr)
         Dim close As New bGuaranteeIssue
@@ -352,9 +352,17 @@ Public Class BillsJobTests
         Assert.Equal(1S, ext.RetireAuthorised)
         Assert.True(limit.GetRecord(bgAc, 1))
         Assert.Equal(0D, limit.usedlimit)
-        Dim back As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars = ' Contra for BG Expire Against " & bgAc & "' order by crdr")
+        Dim back As DataTable = Rows("select acno, crdr, amount, scrollid from dailytransactions where particulars = ' Contra for BG Expire Against " & bgAc & "' order by crdr")
         Assert.Equal(2, back.Rows.Count)
         Assert.Equal(BgLiabilityHead, CDbl(back.Rows(1)("acno")))
+        ' The retirement's vouchers went in passed: a second user's pass of their scroll is refused, the heads
+        ' stand where they stood before the issue and the guarantee account holds the 100000 credited.
+        Dim second As New bDailyTransactions With {.Supervisor = 2, .AuthorisationNode = 3}
+        For Each scroll As Integer In {CInt(back.Rows(0)("scrollid"))}
+            Assert.False(second.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, Br))
+            Assert.StartsWith(second.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0238") & "|", second.ErrorStr)
+        Next
+        Assert.Equal({heads0(0), heads0(1), 100000D}, {Balance(BgAssetHead, True), Balance(BgLiabilityHead, True), Balance(bgAc)})
         Dim closed As New bAccounts
         Assert.True(closed.GetRecord(bgAc))
         Assert.Equal(EnumClass.AccountStatusEnum.Cancelled, closed.Status)
