@@ -508,7 +508,7 @@ ChargesDone:
 #End Region
     ' Plain form (the code shows no fuller one): the contra pair of PostAcEntriesONBGCancel the
     ' other way round. On issue the asset control account takes CrDr 6 and the liability control
-    ' account CrDr 3, both for Amount, on the branch working date.
+    ' account CrDr 3, both for Amount, on the branch working date, passed (PassIssue posts them).
     Private Function PostAcEntriesOnBGIssue() As Boolean
         Dim oTxn As New bDailyTransactions
         Dim oGtCtrl As New bGuaranteeCtrl
@@ -523,6 +523,7 @@ ChargesDone:
                 lCrDr = IIf(lAcNo = oGtCtrl.AssetAcNo, 6, 3)
                 With oTxn
                     .TrnProcessType = 5
+                    .Authorised = 1
                     .AcNo = lAcNo
                     .BranchCode = Me.BranchCode
                     .TrnDate = FetchWorkingDate(Me.BranchCode)

@@ -327,7 +327,7 @@ Public Class BillsJobTests
         Assert.True(limit.GetRecord(bgAc, 1))
         Assert.Equal(100000D, limit.usedlimit)
         Assert.Equal(10000D, CDec(Rows("select newmaramount from guaranteemarginchange where acno = " & bgAc).Rows(0)(0)))
-        Dim contra As DataTable = Rows("select acno, amount from dailytransactions where particulars = ' Contra for BG Issue Against " & bgAc & "' order by crdr desc")
+        Dim contra As DataTable = Rows("select acno, amount, scrollid from dailytransactions where particulars = ' Contra for BG Issue Against " & bgAc & "' order by crdr desc")
         Assert.Equal(2, contra.Rows.Count)
         Assert.Equal(BgAssetHead, CDbl(contra.Rows(0)("acno")))
         Assert.Equal(BgLiabilityHead, CDbl(contra.Rows(1)("acno")))
@@ -355,10 +355,10 @@ Public Class BillsJobTests
         Dim back As DataTable = Rows("select acno, crdr, amount, scrollid from dailytransactions where particulars = ' Contra for BG Expire Against " & bgAc & "' order by crdr")
         Assert.Equal(2, back.Rows.Count)
         Assert.Equal(BgLiabilityHead, CDbl(back.Rows(1)("acno")))
-        ' The retirement's vouchers went in passed: a second user's pass of their scroll is refused, the heads
-        ' stand where they stood before the issue and the guarantee account holds the 100000 credited.
+        ' The issue's and the retirement's vouchers went in passed: a second user's pass of their scrolls is refused,
+        ' the heads stand where they stood before the issue and the guarantee account holds the 100000 credited.
         Dim second As New bDailyTransactions With {.Supervisor = 2, .AuthorisationNode = 3}
-        For Each scroll As Integer In {CInt(back.Rows(0)("scrollid"))}
+        For Each scroll As Integer In {CInt(contra.Rows(0)("scrollid")), CInt(back.Rows(0)("scrollid"))}
             Assert.False(second.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, Br))
             Assert.StartsWith(second.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0238") & "|", second.ErrorStr)
         Next
