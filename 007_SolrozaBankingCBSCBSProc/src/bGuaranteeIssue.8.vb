@@ -67,6 +67,9 @@ Partial Public Class bGuaranteeIssue
             With oTxn
                 '********************Account- Asset Account ( Debit )*********************
                 .TrnProcessType = 5
+                ' Posted at the pass (PassCancel, PassRetire), with the passing user as supervisor: every
+                ' voucher below goes in passed, as the other entries inserted with process type 5 do.
+                .Authorised = 1
                 .AcNo = oGtCtrl.AssetAcNo
                 .BranchCode = Me.BranchCode
                 .TrnDate = pOperative
@@ -505,7 +508,7 @@ ChargesDone:
 #End Region
     ' Plain form (the code shows no fuller one): the contra pair of PostAcEntriesONBGCancel the
     ' other way round. On issue the asset control account takes CrDr 6 and the liability control
-    ' account CrDr 3, both for Amount, on the branch working date.
+    ' account CrDr 3, both for Amount, on the branch working date, passed (PassIssue posts them).
     Private Function PostAcEntriesOnBGIssue() As Boolean
         Dim oTxn As New bDailyTransactions
         Dim oGtCtrl As New bGuaranteeCtrl
@@ -520,6 +523,7 @@ ChargesDone:
                 lCrDr = IIf(lAcNo = oGtCtrl.AssetAcNo, 6, 3)
                 With oTxn
                     .TrnProcessType = 5
+                    .Authorised = 1
                     .AcNo = lAcNo
                     .BranchCode = Me.BranchCode
                     .TrnDate = FetchWorkingDate(Me.BranchCode)
