@@ -563,6 +563,17 @@ CREATE TABLE ddpaidunauthorised (
   BranchCode int, InstrumentAlpha varchar(6), InstrumentNumber int
 )
 GO
+-- The entries of an ECS file taken in (bECSRBIFileDtl, every column its FillRs writes); Auto is numbered by the
+-- server (the code leaves it empty on a new row), the key the modify saves by. markECSAuthorised writes
+-- Supervisor, EntryGenerated, Reason (an ECSReturnReason code) and ReturnCharge.
+CREATE TABLE ECSRBIFileDtl (
+  Auto int IDENTITY(1,1) NOT NULL, ECSFileAuto int, ECSTransDate datetime, ECSTransCode smallint, ECSTransAmount money,
+  LedgerNo varchar(20), DestAcHolder varchar(100), DestAcType int, DestAcno numeric(18,0), DestSortCode varchar(20),
+  UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50), ItemSeqNo varchar(20), CheckSum varchar(50),
+  UserShortName varchar(100), Status smallint, Authorised smallint, Operator int, Supervisor int, EntryGenerated smallint,
+  Reason int, InvalidAcno varchar(30), BranchCode int, ReturnCharge money, PRIMARY KEY (Auto)
+)
+GO
 -- ECS entries of sub-member banks (dInwardClearingFile numbers Auto).
 CREATE TABLE ECSRBIFileDtlSubMember (
   Auto int NOT NULL, ECSTransDate datetime, ECSTransCode smallint, PRIMARY KEY (Auto)

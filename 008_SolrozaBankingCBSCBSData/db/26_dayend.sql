@@ -130,20 +130,6 @@ CREATE TABLE RemitTransaction (
   IsCancelAuthorised tinyint
 )
 GO
-IF OBJECT_ID('ECSRBIFileDtl') IS NULL
-CREATE TABLE ECSRBIFileDtl (
-  Auto int,
-  BranchCode int,
-  ECSTransCode smallint,
-  ECSTransDate datetime,
-  EcsTransAmount money,
-  ItemSeqNo varchar(20),
-  DestAcno numeric(18,0),
-  Operator int,
-  Status tinyint,
-  Authorised tinyint
-)
-GO
 IF OBJECT_ID('BankCreditLine') IS NULL
 CREATE TABLE BankCreditLine (
   Auto int NOT NULL,

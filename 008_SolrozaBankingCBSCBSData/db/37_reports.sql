@@ -298,9 +298,8 @@ GO
 -- batch's entry date (clsReport3.GetAadhaarPaymentReport), the alert's sent status (clsReport3/5's SMS reports), the
 -- salary bag payment's paying branch and supervisor (clsReport4.GetSalaryBagEmpDtl), the slip booking's cheque number
 -- and particulars (clsReport4.GetSlipBookingTransData), the repayment schedule's extended flag
--- (clsReport5.GetDrawalWiseRePaymentSchedule), the nominee's flag and modification time (ClsReport1.getNominees),
--- the capital note issue's supervisor (clsReport4.GetCapitalIssue) and the ECS file line's destination holder, sort
--- code and user fields that bECSRBIFileDtl writes (clsReport5.GetECSReport).
+-- (clsReport5.GetDrawalWiseRePaymentSchedule), the nominee's flag and modification time (ClsReport1.getNominees)
+-- and the capital note issue's supervisor (clsReport4.GetCapitalIssue).
 ALTER TABLE AssignmentListCaller ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
 GO
 ALTER TABLE AssignmentListFieldOfficer ADD NextDueDate datetime, JobPriority smallint, OverDueAmount money
@@ -320,8 +319,6 @@ GO
 ALTER TABLE Nominees ADD Flag smallint, ModifiedOn datetime
 GO
 ALTER TABLE CapitalNoteIssue ADD Spr int
-GO
-ALTER TABLE ECSRBIFileDtl ADD DestAcHolder varchar(100), DestSortCode varchar(20), UserNumber numeric(18,0), UserName varchar(100), UserDebit varchar(50)
 GO
 -- More columns report functions read that their tables lacked: the bond register's bond columns over
 -- ShareStockSecurity (clsVELTAZOReport.GetDCBBondRegister), the gold loan due-date register's member and unit counts

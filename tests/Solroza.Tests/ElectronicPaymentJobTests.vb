@@ -126,6 +126,19 @@ Public Class ElectronicPaymentJobTests
         Next
         Dim file As DataTable = New bECSTransactions().GetList("select * from ecstransactions where authorised = 1 and ecsclientauto = " & m.Auto_Renamed)
         Assert.Equal({1200D, 800D}, file.Rows.Cast(Of DataRow).OrderBy(Function(r) CInt(r("SrNo"))).Select(Function(r) CDec(r("ECSTransAmount"))).ToArray())
+
+        ' The clearing house's line for the first debit, taken in, then marked authorised by the checker.
+        Dim line As New bECSRBIFileDtl With {.BranchCode = Br, .ECSTransDate = WorkingDate, .ECSTransCode = 66, .ECSTransAmount = 1200D,
+            .DestAcno = CStr(sb), .UserNumber = 1401, .UserName = "J14 INSURANCE CO", .Operator_Renamed = "1"}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim lineSql As String = "select * from ecsrbifiledtl where branchcode = " & Br & " and destacno = " & sb & " and ecstranscode = 66 order by auto desc"
+        Assert.True(line.GetRecord(lineSql))
+        Assert.Equal(0S, line.Authorised)
+        line.Supervisor = CStr(checker)
+        Assert.True(line.markECSAuthorised(line.Auto_Renamed, Br))
+        Assert.True(line.GetRecord(lineSql))
+        Assert.Equal({1S, 1S}, {line.Authorised, line.EntryGenerated})
+        Assert.Equal(CStr(checker), line.Supervisor)
     End Sub
 
     <Fact>
