@@ -219,13 +219,15 @@ CREATE TABLE TrnPassBook (
   PRIMARY KEY (Auto, TrnDate, BranchCode)
 )
 GO
--- Cheques paid by a passed debit voucher (vstlProc_DailyTransInsert).
+-- Cheques paid by a passed debit voucher (vstlProc_DailyTransInsert). bChequePaid saves a row by the account
+-- and cheque number dChequePaid.GetRecord selects it by (the series only where one is given; it may be empty).
 CREATE TABLE ChequePaid (
-  Acno numeric(18,0),
+  Acno numeric(18,0) NOT NULL,
   ChequeAlpha varchar(6),
-  ChequeNo int,
+  ChequeNo int NOT NULL,
   Amount money,
-  PaidDate datetime
+  PaidDate datetime,
+  PRIMARY KEY (Acno, ChequeNo)
 )
 GO
 

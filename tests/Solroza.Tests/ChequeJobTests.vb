@@ -79,6 +79,15 @@ Public Class ChequeJobTests
         Transfer(acno, Head, 400D, start)
         Assert.True(book.GetRecordForTransaction(1001, acno, start, Series))
         Assert.Equal("1" & New String("0"c, 24), book.PaidInd)
+        ' The passed debit's particulars corrected (a modify of a passed entry marks its leaf again and updates
+        ' the leaf's paid row rather than adding one).
+        Dim paidDr As New bDailyTransactions
+        Assert.True(paidDr.GetRecord(1001, #12/14/2026#, CInt(Rows("select auto from dailytransactions where acno = " & acno & " and chequenumber = " & start).Rows(0)(0)), Nothing, Nothing))
+        paidDr.TrnProcessType = EnumClass.TransProcessEnum.Modification : paidDr.Particulars = "J10 CHEQUE 1"
+        Assert.True(paidDr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), paidDr.ErrorStr)
+        Dim paid As New bChequePaid
+        Assert.True(paid.GetRecord(acno, start, Series))
+        Assert.Equal(400D, paid.Amount)
         Assert.True(book.ChequeStatusMarking(1, acno, start + 1, Series))
         Dim check As New bChequeBook
         Assert.False(check.IsValidChequeNumber(acno, start, 1001, Series, False))
