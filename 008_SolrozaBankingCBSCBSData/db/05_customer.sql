@@ -876,7 +876,8 @@ GO
 -- One mobile provider for CellProvider1/2 and CustCellDetails.ProviderId.
 INSERT INTO CellProviderMaster (Code, Descr) VALUES (1, 'MOBILE PROVIDER')
 GO
--- A customer's additional details (bCustAdditionalInfo; the new-customer exception report joins it).
+-- A customer's additional details (bCustAdditionalInfo; the new-customer exception report joins it, the customer
+-- check list reads its licence columns too).
 CREATE TABLE CustAdditionalInfo (
   Code int NOT NULL PRIMARY KEY,
   FatherName varchar(60), IBAN varchar(40), PlaceOfBrith varchar(40),
@@ -885,7 +886,8 @@ CREATE TABLE CustAdditionalInfo (
   PanNoChangeTinNo varchar(30), PrniciplePlaceOfOper varchar(60), DocReceOfArticleifIncor smallint,
   NatureOfBusiness varchar(60), OwnerOfBusiness varchar(60), OwnerShipType varchar(30), BoardResoluAuthoOpenOfAc smallint,
   LetterofRefeNoofMini varchar(60), AuthoAgencyType varchar(30), AuthoAgencyDate datetime, AuthoAgencyNo varchar(30),
-  TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint
+  TanNo varchar(30), NationalTinNo varchar(30), ContactMobileno varchar(20), Status tinyint,
+  LicenseIssueDate datetime, LicenseExpiryDate datetime, LicenseIssueAuthority varchar(60), LicenseIssuePlace varchar(40)
 )
 GO
 
