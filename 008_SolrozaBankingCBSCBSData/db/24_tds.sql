@@ -125,6 +125,9 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, C
 GO
 
 -- Income tax codes (bIncomeTax): a code's rate and yearly interest limit, read for a customer's ITCode.
+-- The reports read a code's description per language (ClsReport1.GetSubQueryForLang, dStatistics.GetInComeTax:
+-- the EN-US row, its text replaced by the row of the user's language); bIncomeTax writes no LangId and saves
+-- by Code, so a row is the EN-US one.
 IF OBJECT_ID('IncomeTax') IS NULL
 CREATE TABLE IncomeTax (
   Code smallint NOT NULL,
@@ -133,6 +136,7 @@ CREATE TABLE IncomeTax (
   Rate money,
   Member smallint,
   FormType smallint,
+  LangId varchar(10) NOT NULL DEFAULT 'EN-US',
   PRIMARY KEY (Code)
 )
 GO

@@ -80,6 +80,15 @@ Public Class TdsJobTests
         Dim credited As Decimal = CDec(applied.Select("crdr = 3")(0)(1)), tax As Decimal = CDec(applied.Select("crdr = 6")(0)(1))
         Assert.Equal({"6|" & credited.ToString("0.0000")}, Legs(PaidHead, last))
         Assert.Equal({"3|" & tax.ToString("0.0000")}, Legs(PaidHead + 1, last))
+
+        ' The customer directory and the deposits' interest register name the first depositor's income tax code
+        ' by its description in the user's language (the code's EN-US row); the customer check list joins only
+        ' the row of the culture's language (none here), so it lists the depositor with the code alone.
+        Dim found As Boolean, reports As New ClsReport1("MAIN", "PUNE", "MH")
+        Dim list As DataTable = DirectCast(reports.GetCustCheckList(found, WorkingDate, True, 1, 1, 1, 1, Br, "admin", 3, CStr(cust), CStr(cust)).DataSource, DataTable)
+        Dim dir As DataTable = DirectCast(reports.GetCustomerDirectory(found, 1, CStr(cust), CStr(cust), True, WorkingDate, Br, "admin", 3).DataSource, DataTable)
+        Dim register As DataTable = DirectCast(reports.getInterestRegister(found, fd, fd, 0, 999, WorkingDate, Br, "admin", 3).DataSource, DataTable)
+        Assert.Equal({"24", "J24 INCOME TAX", "J24 INCOME TAX"}, {CStr(list.Rows(0)("itcode")), CStr(dir.Rows(0)("it")), CStr(register.Rows(0)("itcodedescr"))})
     End Sub
 
     ' Income tax code 24: 10% above 10000 a year (bIncomeTax), entered once.
