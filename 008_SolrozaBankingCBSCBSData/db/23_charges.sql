@@ -444,6 +444,13 @@ CREATE TABLE SkipCharges (
   PRIMARY KEY (Acno)
 )
 GO
+-- Charges waived for an account on a day (bChargesWaiver: a percentage or flat amount of a charge type; Auto from
+-- GetNextAutoNo, the key it saves by; read by account, date and charge type where a charge is raised).
+CREATE TABLE ChargesWaiver (
+  Auto int NOT NULL, Acno numeric(18,0), BranchCode int, TrnDate datetime, ChargesType smallint, Percentage money,
+  FlatAmount money, Status smallint, Operator int, PRIMARY KEY (Auto)
+)
+GO
 -- VAT patterns by period (dVATPattern reads them by pattern number and date).
 CREATE TABLE VATTaxPattern (
   PatternNo varchar(20),

@@ -83,6 +83,16 @@ Public Class ChargesJobTests
         Assert.Equal(950D, Balance(accounts(0)))
         Assert.Equal(income + 40D, Balance(IncomeHead, True))
         Assert.Equal(tax0 + 10D, Balance(TaxHead, True))
+
+        ' Half the first account's cheque book charge waived for the day, read back as an issue reads it
+        ' (by account, day and charge).
+        Dim half As New bChargesWaiver With {.BranchCode = Br, .Acno = accounts(0), .Percentage = 50D, .OperatorID = 1,
+            .ChargesType = EnumCharges.ChargesEnum.chgChequebookIssueCharges}
+        Assert.True(half.IsValid(), half.ErrorStr)
+        Assert.True(half.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim waived As New bChargesWaiver
+        Assert.True(waived.GetRecordByAcno_ChgType_Date(accounts(0), WorkingDate, EnumCharges.ChargesEnum.chgChequebookIssueCharges))
+        Assert.Equal(50D, waived.Percentage)
     End Sub
 
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
