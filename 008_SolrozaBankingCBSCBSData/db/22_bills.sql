@@ -611,6 +611,14 @@ CREATE TABLE GuaranteeMarginChange (
 )
 GO
 
+-- Documents kept for a guarantee (bGuaranteeDocument; FileNumber numbered per account and guarantee (LimitNo =
+-- GuaranteeIssue.GuaranteeNo) by dGuaranteeDocument, which selects a row by the three).
+CREATE TABLE GuaranteeDocument (
+  BranchCode int, AcNo numeric(18,0) NOT NULL, LimitNo int NOT NULL, FileNumber smallint NOT NULL, FileName varchar(200),
+  Document image, PRIMARY KEY (AcNo, LimitNo, FileNumber)
+)
+GO
+
 -- A guarantee as it stood before an extension (bGuaranteeExtendHistory; Auto from GetNextAutoNo,
 -- ValidInd 0 waiting, 1 passed, 9 rejected).
 CREATE TABLE GuaranteeExtendHistory (

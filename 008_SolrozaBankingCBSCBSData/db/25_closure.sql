@@ -157,8 +157,6 @@ IF OBJECT_ID('GoldSecurity') IS NULL CREATE TABLE GoldSecurity (Acno numeric(18,
 GO
 IF OBJECT_ID('GuaranteeCtrl') IS NULL CREATE TABLE GuaranteeCtrl (LiabilityAcNo numeric(18,0), AssetAcNo numeric(18,0), MarginAcNo numeric(18,0))
 GO
-IF OBJECT_ID('GuaranteeDocument') IS NULL CREATE TABLE GuaranteeDocument (AcNo numeric(18,0))
-GO
 IF OBJECT_ID('GuaranteeExtendHistory') IS NULL CREATE TABLE GuaranteeExtendHistory (Acno numeric(18,0))
 GO
 IF OBJECT_ID('GuaranteeIssue') IS NULL CREATE TABLE GuaranteeIssue (Acno numeric(18,0), OtherBankAcNo numeric(18,0))

@@ -330,6 +330,12 @@ Public Class BillsJobTests
         Assert.Equal(2, contra.Rows.Count)
         Assert.Equal(BgAssetHead, CDbl(contra.Rows(0)("acno")))
         Assert.Equal(BgLiabilityHead, CDbl(contra.Rows(1)("acno")))
+        ' The guarantee deed kept with it: numbered 1 and listed among the passed guarantee's documents.
+        Dim deed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = bg.GuaranteeNo, .FileName = "J22 DEED.PDF", .Document = New Byte() {37, 80, 68, 70}}
+        Assert.True(deed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(deed.GetRecord(bgAc, bg.GuaranteeNo, 1S))
+        Assert.Equal(New Byte() {37, 80, 68, 70}, CType(deed.Document, Byte()))
+        Assert.Equal("J22 DEED.PDF", CStr(deed.GetGntDocumentList(bgAc, bg.GuaranteeNo).Rows(0)("FileName")))
 
         ' Extended by 3 months (entered on the expiring guarantee, passed by a second user): the expiry moves on.
         Dim ext As New bGuaranteeIssue
