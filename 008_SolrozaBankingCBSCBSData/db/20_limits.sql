@@ -205,6 +205,17 @@ CREATE TABLE SecurityDetailsEntry (
 )
 GO
 
+-- Premium slabs of a limit's insurance (bInsuranceSlabDetails; SerialNo numbered per account, limit, security code
+-- and serial by dInsuranceSlabDetails, which selects a row by the five).
+CREATE TABLE InsuranceSlabDetails (
+  BranchCode int, Acno numeric(18,0) NOT NULL, LimitNumber smallint NOT NULL, SecurityCode smallint NOT NULL,
+  SecuritySrNo smallint NOT NULL, SerialNo smallint NOT NULL, RiskFactor smallint, SlabAmount money, Add1 varchar(100),
+  Add2 varchar(100), City varchar(50), Remarks varchar(200), CreatedOn datetime, ModifiedOn datetime, Flag smallint,
+  Status smallint, Operator int, Supervisor int,
+  PRIMARY KEY (Acno, LimitNumber, SecurityCode, SecuritySrNo, SerialNo)
+)
+GO
+
 -- A limit's insurance being entered, cleared with the entry table above by account and DummyNode.
 IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0), LimitNo smallint, DummyNode smallint)
 GO

@@ -64,6 +64,13 @@ Public Class LimitJobTests
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(54000D, lmt.DrawingPower)
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, LoanJobTests.Br, adv, 1S, 2))
+        ' The gold's insurance cover of 60000 as the limit's first premium slab (numbered 1).
+        Dim slab As New bInsuranceSlabDetails With {.BranchCode = LoanJobTests.Br, .Acno = adv, .LimitNumber = 1, .SecurityCode = 1,
+            .SecuritySrNo = 1, .SlabAmount = 60000D, .Remarks = "J20 GOLD COVER", .Operator_Renamed = 1}
+        Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim slabBack As New bInsuranceSlabDetails
+        Assert.True(slabBack.GetRecord(adv, 1, 1, 1, 1))
+        Assert.Equal(60000D, slabBack.SlabAmount)
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(adv))
         Assert.Equal(54000D, ac.AccountMaster.DrawingPower)
