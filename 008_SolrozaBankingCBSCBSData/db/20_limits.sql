@@ -215,6 +215,16 @@ CREATE TABLE InsuranceSlabDetails (
   PRIMARY KEY (Acno, LimitNumber, SecurityCode, SecuritySrNo, SerialNo)
 )
 GO
+-- The slabs of an insurance master (bInsuranceSlabDtl through bInsuranceMaster's collection; SerialNo numbered per
+-- account, limit and security serial by dInsuranceSlabDtl, which selects a row by the four, as InsuranceMaster is
+-- keyed by the account's limit).
+CREATE TABLE InsuranceSlabDtl (
+  BranchCode int, Acno numeric(18,0) NOT NULL, LimitNo smallint NOT NULL, SecurityCode smallint, SecuritySrNo smallint NOT NULL,
+  SerialNo smallint NOT NULL, RiskFactor smallint, SlabAmount money, Add1 varchar(100), Add2 varchar(100), City varchar(50),
+  Remarks varchar(200), Flag int, DummyNode smallint, CustNo int, CustSecLineNo int,
+  PRIMARY KEY (Acno, LimitNo, SecuritySrNo, SerialNo)
+)
+GO
 
 -- A limit's insurance being entered, cleared with the entry table above by account and DummyNode.
 IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0), LimitNo smallint, DummyNode smallint)

@@ -177,8 +177,6 @@ IF OBJECT_ID('IBBeneficiaryAccounts') IS NULL CREATE TABLE IBBeneficiaryAccounts
 GO
 IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0))
 GO
-IF OBJECT_ID('InsuranceSlabDtl') IS NULL CREATE TABLE InsuranceSlabDtl (Acno numeric(18,0))
-GO
 IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry (Acno numeric(18,0))
 GO
 IF OBJECT_ID('InterestPaymentDetail') IS NULL CREATE TABLE InterestPaymentDetail (PayToAcno numeric(18,0))
