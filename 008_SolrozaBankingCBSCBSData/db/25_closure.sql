@@ -181,8 +181,6 @@ IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry
 GO
 IF OBJECT_ID('InterestPaymentDetail') IS NULL CREATE TABLE InterestPaymentDetail (PayToAcno numeric(18,0))
 GO
-IF OBJECT_ID('LotteryGeneration') IS NULL CREATE TABLE LotteryGeneration (Acno numeric(18,0))
-GO
 IF OBJECT_ID('ManagerReportMapping') IS NULL CREATE TABLE ManagerReportMapping (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('OffLineTransactions') IS NULL CREATE TABLE OffLineTransactions (Acno numeric(18,0))

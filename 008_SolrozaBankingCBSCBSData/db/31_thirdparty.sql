@@ -614,41 +614,11 @@ CREATE TABLE BullionCategories (
 )
 GO
 -- Lottery tickets generated for the accounts holding the minimum balance over a period (bLotteryGeneration through
--- dLotteryGeneration, numbered on Auto, TicketNumber = Auto, saved through UpdateDataTable; ClsReportHO.GetLotteryReport):
--- the columns 25_closure.sql's stand-in of it (Acno) lacks, and its key.
-ALTER TABLE LotteryGeneration ADD Auto int NOT NULL
-GO
-ALTER TABLE LotteryGeneration ADD BatchID int
-GO
-ALTER TABLE LotteryGeneration ADD FromDate datetime
-GO
-ALTER TABLE LotteryGeneration ADD ToDate datetime
-GO
-ALTER TABLE LotteryGeneration ADD GenerateDate datetime
-GO
-ALTER TABLE LotteryGeneration ADD MinBalance money
-GO
-ALTER TABLE LotteryGeneration ADD TotalUnits int
-GO
-ALTER TABLE LotteryGeneration ADD TicketNumber int
-GO
-ALTER TABLE LotteryGeneration ADD AmountPerUnit money
-GO
-ALTER TABLE LotteryGeneration ADD CurrencyForAmtPerUnit varchar(10)
-GO
-ALTER TABLE LotteryGeneration ADD ConvRateForUnitCCy numeric(18,6)
-GO
-ALTER TABLE LotteryGeneration ADD ConvRateForAcnoCCy varchar(20)
-GO
-ALTER TABLE LotteryGeneration ADD IsPrinted smallint
-GO
-ALTER TABLE LotteryGeneration ADD PrintDate datetime
-GO
-ALTER TABLE LotteryGeneration ADD Status smallint
-GO
-ALTER TABLE LotteryGeneration ADD Operator int
-GO
-ALTER TABLE LotteryGeneration ADD Supervisor int
-GO
-ALTER TABLE LotteryGeneration ADD PRIMARY KEY (Auto)
+-- dLotteryGeneration, numbered on Auto, TicketNumber = Auto, saved through UpdateDataTable; ClsReportHO.GetLotteryReport).
+CREATE TABLE LotteryGeneration (
+  Auto int NOT NULL, Acno numeric(18,0), BatchID int, FromDate datetime, ToDate datetime, GenerateDate datetime,
+  MinBalance money, TotalUnits int, TicketNumber int, AmountPerUnit money, CurrencyForAmtPerUnit varchar(10),
+  ConvRateForUnitCCy numeric(18,6), ConvRateForAcnoCCy varchar(20), IsPrinted smallint, PrintDate datetime,
+  Status smallint, Operator int, Supervisor int, PRIMARY KEY (Auto)
+)
 GO
