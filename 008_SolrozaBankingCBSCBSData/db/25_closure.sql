@@ -189,8 +189,6 @@ IF OBJECT_ID('QISTransaction') IS NULL CREATE TABLE QISTransaction (Acno numeric
 GO
 IF OBJECT_ID('Signatures') IS NULL CREATE TABLE Signatures (Acno numeric(18,0))
 GO
-IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (AcNo numeric(18,0))
-GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
 GO
 
@@ -269,11 +267,10 @@ CREATE TABLE LoanCRMDetail (
 )
 GO
 -- Solvency certificates issued for an account (bSolvencyCertificate through dSolvencyCertificate, numbered on Auto
--- and saved through UpdateDataTable; clsReport5.GetNonFundBusiness counts them by CertificateDate): the columns
--- the one-column stand-in above lacks, and its key.
-ALTER TABLE SolvencyCertificate ADD Auto int NOT NULL, BranchCode int, CertificateDate datetime, Remarks varchar(200),
+-- and saved through UpdateDataTable; clsReport5.GetNonFundBusiness counts them by CertificateDate).
+CREATE TABLE SolvencyCertificate (
+  Auto int NOT NULL, AcNo numeric(18,0), BranchCode int, CertificateDate datetime, Remarks varchar(200),
   SignedBy int, Designation varchar(100), Charges money, ChargesPattern varchar(20), Operator int, Supervisor int,
-  Status smallint, IsAuthorised smallint, EntryNode smallint, AuthoriseNode smallint
-GO
-ALTER TABLE SolvencyCertificate ADD PRIMARY KEY (Auto)
+  Status smallint, IsAuthorised smallint, EntryNode smallint, AuthoriseNode smallint, PRIMARY KEY (Auto)
+)
 GO
