@@ -220,6 +220,13 @@ CREATE TABLE ChequebookWithdrawLog (
   EntryNode int, PRIMARY KEY (Auto)
 )
 GO
+-- Cheque books deleted (bChequeBookDeleteHistory, written when bChequeBook's deletion is passed; Auto from
+-- GetNextAutoNo, the key it saves by; the cheque book issue scroll and the exceptional report list them).
+CREATE TABLE ChequeBookDeleteHistory (
+  Auto int NOT NULL, TrnDate datetime, BranchCode int, Acno numeric(18,0), StartNo int, Pages smallint, Series varchar(6),
+  IssueDate datetime, IssOpr int, IssSpr int, DelOpr int, DelSpr int, Status smallint, Authorised smallint, PRIMARY KEY (Auto)
+)
+GO
 -- Cheque leaves reprinted (dChequeBook inserts its values by position, in this order; Auto, last, is
 -- numbered by the server, which the code sets on Oracle only).
 CREATE TABLE ChequeBookRePrint (

@@ -141,8 +141,6 @@ IF OBJECT_ID('BuyerLimit') IS NULL CREATE TABLE BuyerLimit (Acno numeric(18,0))
 GO
 IF OBJECT_ID('CallBackAccountHistory') IS NULL CREATE TABLE CallBackAccountHistory (Acno numeric(18,0))
 GO
-IF OBJECT_ID('ChequeBookDeleteHistory') IS NULL CREATE TABLE ChequeBookDeleteHistory (Acno numeric(18,0))
-GO
 IF OBJECT_ID('ChequeBookStockTrns') IS NULL CREATE TABLE ChequeBookStockTrns (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('DocumentReceiveMaster') IS NULL CREATE TABLE DocumentReceiveMaster (Acno numeric(18,0))

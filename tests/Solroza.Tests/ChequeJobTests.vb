@@ -98,6 +98,25 @@ Public Class ChequeJobTests
         check = New bChequeBook
         Assert.False(check.IsValidChequeNumber(acno, start + 25, 1001, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0148") & "|", check.ErrorStr)
+
+        ' The second book issued to the account too and deleted unused: asked by the maker, passed by the
+        ' checker, it leaves the account's books for the deleted books' history.
+        Dim second As New bChequeBookStockTrnBr With {.BranchCode = 1001, .Acno = acno, .CustCode = custNo, .Pages = 25, .Series = Series,
+            .StartPage = start + 25, .lngNoOfBooks = 1, .CurrencyCode = "INR", .lngUserID = 1, .DispatchThru = "BY HAND"}
+        Assert.True(second.MarkChequeBookForCustomer(False), second.ErrorStr)
+        Dim secondAuto As Integer = CInt(second.GetListForCustomerDespatchAutho(1001, 0).Select("acno=" & acno)(0)("auto"))
+        Assert.True(second.PassRejectForCustomerDespatch(secondAuto, supervisor, False, EnumClass.TransactionPassRejectEnum.Pass), second.ErrorStr)
+        Dim del As New bChequeBook
+        Assert.True(del.GetRecord(1001, acno, Series, CStr(start + 25), 25))
+        del.DeleteChqBook = True : del.RefOperator = 1
+        Assert.True(del.IsValidDeleteChqBook(), del.ErrorStr)
+        Assert.True(del.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim passDel As New bChequeBook With {.Acno = acno, .ChequeAlpha = Series, .ChequeNumber = start + 25, .Pages = 25, .DeleteChqBook = True, .RefSupervisor = supervisor}
+        Assert.True(passDel.Pass(1001))
+        Assert.False(New bChequeBook().GetRecord(1001, acno, Series, CStr(start + 25), 25))
+        Dim deleted As New bChequeBookDeleteHistory
+        Assert.True(deleted.GetRecord(CInt(Rows("select max(auto) from chequebookdeletehistory where acno = " & acno).Rows(0)(0))))
+        Assert.Equal({start + 25, 1, supervisor}, {deleted.StartNo, deleted.DelOpr, deleted.DelSpr})
     End Sub
 
     ' A transfer batch Dr drAcno / Cr crAcno, passed; the debit quotes leaf chq of the series when given.
