@@ -141,10 +141,6 @@ IF OBJECT_ID('BuyerLimit') IS NULL CREATE TABLE BuyerLimit (Acno numeric(18,0))
 GO
 IF OBJECT_ID('CallBackAccountHistory') IS NULL CREATE TABLE CallBackAccountHistory (Acno numeric(18,0))
 GO
-IF OBJECT_ID('ChargesWaiver') IS NULL CREATE TABLE ChargesWaiver (Acno numeric(18,0))
-GO
-IF OBJECT_ID('ChequeBookDeleteHistory') IS NULL CREATE TABLE ChequeBookDeleteHistory (Acno numeric(18,0))
-GO
 IF OBJECT_ID('ChequeBookStockTrns') IS NULL CREATE TABLE ChequeBookStockTrns (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('DocumentReceiveMaster') IS NULL CREATE TABLE DocumentReceiveMaster (Acno numeric(18,0))
@@ -158,8 +154,6 @@ GO
 IF OBJECT_ID('GoldSecurity') IS NULL CREATE TABLE GoldSecurity (Acno numeric(18,0))
 GO
 IF OBJECT_ID('GuaranteeCtrl') IS NULL CREATE TABLE GuaranteeCtrl (LiabilityAcNo numeric(18,0), AssetAcNo numeric(18,0), MarginAcNo numeric(18,0))
-GO
-IF OBJECT_ID('GuaranteeDocument') IS NULL CREATE TABLE GuaranteeDocument (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('GuaranteeExtendHistory') IS NULL CREATE TABLE GuaranteeExtendHistory (Acno numeric(18,0))
 GO
@@ -181,23 +175,15 @@ IF OBJECT_ID('IBBeneficiaryAccounts') IS NULL CREATE TABLE IBBeneficiaryAccounts
 GO
 IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0))
 GO
-IF OBJECT_ID('InsuranceSlabDetails') IS NULL CREATE TABLE InsuranceSlabDetails (Acno numeric(18,0))
-GO
-IF OBJECT_ID('InsuranceSlabDtl') IS NULL CREATE TABLE InsuranceSlabDtl (Acno numeric(18,0))
-GO
 IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry (Acno numeric(18,0))
 GO
 IF OBJECT_ID('InterestPaymentDetail') IS NULL CREATE TABLE InterestPaymentDetail (PayToAcno numeric(18,0))
-GO
-IF OBJECT_ID('LotteryGeneration') IS NULL CREATE TABLE LotteryGeneration (Acno numeric(18,0))
 GO
 IF OBJECT_ID('ManagerReportMapping') IS NULL CREATE TABLE ManagerReportMapping (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('OffLineTransactions') IS NULL CREATE TABLE OffLineTransactions (Acno numeric(18,0))
 GO
 IF OBJECT_ID('QISTransaction') IS NULL CREATE TABLE QISTransaction (Acno numeric(18,0))
-GO
-IF OBJECT_ID('SolvencyCertificate') IS NULL CREATE TABLE SolvencyCertificate (AcNo numeric(18,0))
 GO
 IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
 GO
@@ -277,11 +263,10 @@ CREATE TABLE LoanCRMDetail (
 )
 GO
 -- Solvency certificates issued for an account (bSolvencyCertificate through dSolvencyCertificate, numbered on Auto
--- and saved through UpdateDataTable; clsReport5.GetNonFundBusiness counts them by CertificateDate): the columns
--- the one-column stand-in above lacks, and its key.
-ALTER TABLE SolvencyCertificate ADD Auto int NOT NULL, BranchCode int, CertificateDate datetime, Remarks varchar(200),
+-- and saved through UpdateDataTable; clsReport5.GetNonFundBusiness counts them by CertificateDate).
+CREATE TABLE SolvencyCertificate (
+  Auto int NOT NULL, AcNo numeric(18,0), BranchCode int, CertificateDate datetime, Remarks varchar(200),
   SignedBy int, Designation varchar(100), Charges money, ChargesPattern varchar(20), Operator int, Supervisor int,
-  Status smallint, IsAuthorised smallint, EntryNode smallint, AuthoriseNode smallint
-GO
-ALTER TABLE SolvencyCertificate ADD PRIMARY KEY (Auto)
+  Status smallint, IsAuthorised smallint, EntryNode smallint, AuthoriseNode smallint, PRIMARY KEY (Auto)
+)
 GO
