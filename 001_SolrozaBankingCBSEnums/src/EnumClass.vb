@@ -4812,8 +4812,8 @@ Public Class EnumClass
         ttNarration = 26
         LoanCharges
         GL
-        CASH
-        RECEIPT_THROUGH_CASH_INSTRUMENT
+        CASH = 1
+        RECEIPT_THROUGH_CASH_INSTRUMENT = 30
         CASH_CLOSING
         Loan_Amout_withdrawal_Reversal
         PayAgainstLoan
@@ -4831,8 +4831,8 @@ Public Class EnumClass
         acTypeDr
         Credittransfer
         FdExtension
-        CLEARING
-        Int_On_Deposit_Payable
+        CLEARING = 2
+        Int_On_Deposit_Payable = 49
         ChargesGenerated
         InsuranceChargesGenerated
         Int_On_Deposit_Effect

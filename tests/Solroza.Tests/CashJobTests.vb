@@ -49,6 +49,13 @@ Public Class CashJobTests
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(1000D, ac.AccountMaster.ClearBalance)
+        ' The receipt, a cash voucher (type 1), is on the cash scroll (option 8) and in the day book.
+        Dim found As Boolean = True
+        Dim scroll = New clsReport5().GetTransactionScroll(found, 0, 99999, "", "", 0, 0, 0, 0, "", "ALL", "ALL", False, 0, 1000D, 1000D,
+                                                          sb, sb, 0, 999999999, 8, 9999, 1, WorkingDate, 1001, "admin", 3)
+        Assert.Equal("J08 CASH", CStr(Assert.Single(DirectCast(scroll.DataSource, DataTable).Rows.Cast(Of DataRow))("particulars")).Trim())
+        Dim book = New clsSociety().GetDCBSubsidiaryDayBook(found, WorkingDate, sb, sb, "admin", 3, 1001, WorkingDate, 1)
+        Assert.Equal(1000D, CDec(Assert.Single(DirectCast(book.DataSource, DataTable).Rows.Cast(Of DataRow))("amount")))
 
         ' A withdrawal of 500 in five notes of 100, passed in the same way.
         Dim wdl As bCashierTransactions = CashEntry(teller, terminal, sb, EnumClass.eReceiptPayment.AcToAcPayment, 500D)
