@@ -341,9 +341,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum ApprovedYesNoEnum
-        APPROVED
-        UNAPPROVED
-        REJECTED
+        APPROVED = 1
+        UNAPPROVED = 0
+        REJECTED = 2
         AUTHORISATIONTRANSACTIONDEFAULTVALUE
     End Enum
 

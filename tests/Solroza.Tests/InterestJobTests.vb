@@ -126,7 +126,7 @@ Public Class InterestJobTests
 
     ' A prime lending rate (bPLRRate) under a new PLR pattern (type 2, bPatternMaster) is entered and
     ' waits for authorisation (Authorised 0), not yet in force in the period it covers (bPLRRate closes
-    ' every new rate on its fixed end date, 31-Dec-2025, so the rate starts before it).
+    ' every new rate on its fixed end date, 31-Dec-2025, so the rate starts before it); then passed.
     <Fact>
     Public Sub PrimeLendingRateWaitsForAuthorisation()
         Client.Run(AddressOf PrimeLendingRateScenario)
@@ -139,10 +139,14 @@ Public Class InterestJobTests
         Dim plr As New bPLRRate With {.PLRNo = code, .PLRRate = 9.5D, .MinPLRRate = 8D, .MaxPLRRate = 11D,
             .StartingDate = #4/1/2025#, .Operator_Renamed = 1, .Authorised = 0}
         Assert.True(plr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Dim waiting = New bPLRRate().GetListForAuthorisation(LoanJobTests.Br, 1).Select("plrno = " & code)
+        Dim waiting = New bPLRRate().GetListForAuthorisation(1001, 1).Select("plrno = " & code)
         Assert.Single(waiting)
         Assert.Equal(9.5D, CDec(waiting(0)("plrrate")))
         Assert.Empty(New bPLRRate().GetCurrentValidPLRList(#6/30/2025#).Select("plrno = " & code))
+        ' Passed by a second user, it is listed as passed: for editing and as the rate in force.
+        Assert.True(New bPLRRate().PassReject(2, code, #4/1/2025#, EnumClass.TransactionPassRejectEnum.PASS))
+        Assert.Single(New bPLRRate().GetListForEdit().Select("plrno = " & code))
+        Assert.Equal(9.5D, CDec(Assert.Single(New bPLRRate().GetCurrentValidPLRList(#6/30/2025#).Select("plrno = " & code))("plrrate")))
     End Sub
 
     Private Const CcType As Short = 40
