@@ -1881,8 +1881,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum CRDR
-        Member_Deposits
-        Interest_Received
+        Member_Deposits = 3
+        Interest_Received = 6
     End Enum
 
     Public Enum CRDRIndicatorEnum
