@@ -6417,8 +6417,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum GetTransType
-        Interest_Debit_Applied
-        Transfer_to_Applied_Accounts
+        Transfer_to_Applied_Accounts = 1
     End Enum
 
     Public Enum AccountTrnTypeEnum

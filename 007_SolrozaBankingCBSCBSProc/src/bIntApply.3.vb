@@ -194,7 +194,7 @@ Partial Public Class bIntApply
                                 vsDTParticular = "Normal Dr. Int. "
                             End If
                             vnDTAcNo = drAcMst("AcNo")
-                            vnDTTrnType = GetTransType.Interest_Debit_Applied
+                            vnDTTrnType = TransactionTypeEnum.IntAppl
                             vnDTBrCode = drAcMst("BranchCode")
 
                             vnDTVchType = EnumClass.VoucherTypeEnum.DebitInterestApplied
@@ -264,7 +264,7 @@ Partial Public Class bIntApply
                         ' rounding or minimum applied.
                         With objAmortiseIntChg
 
-                            .TrnType = GetTransType.Interest_Debit_Applied
+                            .TrnType = TransactionTypeEnum.IntAppl
                             .CrDr = EnumClass.CRDR.Member_Deposits
                             .TrnDate = ApplyDate
                             .RefAcNo = drAcMst("AcNo")
@@ -317,7 +317,7 @@ Partial Public Class bIntApply
                     vnDTCrDr = EnumClass.CRDR.Interest_Received
                     vsDTParticular = "Normal AgCl. Int. "
                     vnDTAcNo = rsTemp(i)("AcNo")
-                    vnDTTrnType = GetTransType.Interest_Debit_Applied
+                    vnDTTrnType = TransactionTypeEnum.IntAppl
                     vnDTBrCode = rsTemp(i)("BranchCode")
                     vnDTVchType = 1010
                     strChargeAcName = rsTemp(i)("AcNo") & " - " & rsTemp(i)("Name").ToString.Trim & " Currency : " & IIf(IsDBNull(rsTemp(i)("CurrencyCode")), "", rsTemp(i)("CurrencyCode"))

@@ -97,6 +97,9 @@ Public Class InterestJobTests
         Assert.Equal(1, im.Rows.Count)
         Assert.Equal({1D, drInt, drInt}, {CDec(im.Rows(0)("intnature")), CDec(im.Rows(0)("amount")), CDec(im.Rows(0)("netamount"))})
         Assert.Equal(QuarterEnd, CDate(im.Rows(0)("intapplydate")))
+        ' The interest, rounded to the rupee (the branch's debit round-off), is debited to the account.
+        Assert.True(ccAc.GetRecord(cc))
+        Assert.Equal(-30178D, ccAc.AccountMaster.ClearBalance)
     End Sub
 
     ' A savings credit rate pattern (bCreditRatePattern) entered from 1-Apr-2025 at 3.5%, then its rate
