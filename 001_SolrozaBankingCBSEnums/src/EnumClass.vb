@@ -985,18 +985,6 @@ Public Class EnumClass
         Purchased
     End Enum
 
-    Public Enum BaseType
-        GL
-        Loans
-        Passbook
-        ODSecured
-        Deposit
-        Bank
-        Employee
-        Assets
-        SOCIETYAC
-    End Enum
-
     Public Enum BaseTypeEnum
         Deposit = 6
         OtherAccount = 1
@@ -1099,6 +1087,10 @@ Public Class EnumClass
         byLoanNatureADPC
         PayOrderAc
         DepositsScheme
+        Passbook
+        ODSecured
+        Employee
+        SOCIETYAC
     End Enum
 
     Public Enum BCPOStatusEnum

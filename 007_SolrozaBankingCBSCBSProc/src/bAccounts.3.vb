@@ -658,7 +658,7 @@ TerminateScript:
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0049") & "|"
                 IsValidAccount = False
             End If
-            If mvarProcessOver = 0 And mvarBaseType <> EnumClass.BaseType.Loans Then
+            If mvarProcessOver = 0 And mvarBaseType <> EnumClass.BaseTypeEnum.LoanAccounts Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0050") & "|"
                 IsValidAccount = False
             End If

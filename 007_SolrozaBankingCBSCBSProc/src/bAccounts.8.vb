@@ -150,7 +150,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
                                 GetNextScreenToProcess()
                             End If
                         End If
-                        If mvarBaseType = Enums.EnumClass.BaseType.Loans Then
+                        If mvarBaseType = Enums.EnumClass.BaseTypeEnum.LoanAccounts Then
                             If NextScreenToProcess = 3 And mvarNomineesProcess = Enums.EnumClass.AccountPrimaryScreenProcess.YesInc Then
                                 CurrentProcess = NextScreenToProcess
                                 GetNextScreenToProcess()

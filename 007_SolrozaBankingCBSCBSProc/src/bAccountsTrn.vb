@@ -102,7 +102,7 @@ Public Class bAccountsTrn
             End If
 
             ' ProcessOver = 0 fails every base type except loans.
-            If Val(tblValid.Rows(0).Item("ProcessOver").ToString) = 0 And (Not (Val(tblValid.Rows(0).Item("BaseType").ToString)) = EnumClass.BaseType.Loans) Then
+            If Val(tblValid.Rows(0).Item("ProcessOver").ToString) = 0 And (Not (Val(tblValid.Rows(0).Item("BaseType").ToString)) = EnumClass.BaseTypeEnum.LoanAccounts) Then
                 IsVal = False
                 strError = strError & GetBusinessMessage(BusinessResource.AccountResource, "Msg0050") & "|"
             End If

@@ -60,7 +60,7 @@ Partial Public Class bClearingTransactions
                ' only to a GL account flagged as multiple credit that equals the bank parameter's
                ' multiple-credit GL account. If the parameter record cannot be read, the
                ' voucher-type mapping stands.
-               If gBaseType(Acno) = BaseType.GL And CreditMultiIndicator = 1 Then
+               If gBaseType(Acno) = BaseTypeEnum.GeneralLedgerAccount And CreditMultiIndicator = 1 Then
                    If objBankParam.GetRecord Then
                        If objBankParam.MutipleCreditGLAcForClg = Acno Then 'Handling CBS-ERROR-CL03-31
                            MyTrnOption = BookingClgTrnOption.MulipleCreditAcBookingClearing

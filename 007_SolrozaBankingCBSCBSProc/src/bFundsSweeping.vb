@@ -396,7 +396,7 @@ Public Class bFundsSweeping
                     ErrorStr = ErrorStr & objAcnt.ErrorStr & "|"
                     Return False
                 End If
-                If (objAcnt.BaseType = Enums.EnumClass.BaseType.Loans) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.ODSecured) Then
+                If (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.LoanAccounts) Or (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.ODSecured) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0700") & "|"
                     Return False
                 End If
@@ -428,7 +428,7 @@ Public Class bFundsSweeping
                     Return False
                 End If
                 'Destination AC for transfer cannot be Loan, OD Secured or Passbook
-                If (objAcnt.BaseType = Enums.EnumClass.BaseType.Loans) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseType.ODSecured) Then
+                If (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.LoanAccounts) Or (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.Passbook) Or (objAcnt.BaseType = Enums.EnumClass.BaseTypeEnum.ODSecured) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0702") & "|"
                     Return False
                 End If

@@ -118,9 +118,9 @@ Partial Public Class uCleringTransactions
                                     Else
                                         With ObjAcMast  'Ac Title
                                             Select Case .BaseType
-                                                Case EnumClass.BaseType.Deposit
-                                                Case EnumClass.BaseType.Bank
-                                                Case EnumClass.BaseType.Loans
+                                                Case EnumClass.BaseTypeEnum.Deposit
+                                                Case EnumClass.BaseTypeEnum.BankAccounts
+                                                Case EnumClass.BaseTypeEnum.LoanAccounts
                                                     With .LoanDetails
                                                         'Updating for Recoveries
                                                         .RecPrinciple = .RecPrinciple + LoanRecPrinciple

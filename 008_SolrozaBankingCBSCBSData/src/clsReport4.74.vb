@@ -253,7 +253,7 @@ Partial Public Class clsReport4
    & " from dailytransactions d left outer join  TrnSpl t " _
    & " on d.Auto =t.TrnNo and t.TrnDate = d.TrnDate and t.BranchCOde = d.BranchCOde  ,  " _
    & " accounts a,accounttype at,branchmaster br,Customer C " _
-   & " where a.basetype=" & BaseType.Employee & " and d.branchcode=br.code and a.actype=at.code" _
+   & " where a.basetype=" & BaseTypeEnum.Employee & " and d.branchcode=br.code and a.actype=at.code" _
    & " and a.currencycode=at.currencycode and d.acno=a.acno and c.code = a.customernumber " _
    & " and d.authorised=1 and IsNull(d.status,0)=0 and (d.type<26 or d.type is null) " _
    & " and c.empid between " & pFromEmpCode & " and " & pToEmpCode & " " _
@@ -282,7 +282,7 @@ Partial Public Class clsReport4
                            & " from monthlytransactions m left outer join  TrnSpl t " _
                            & " on m.Auto = t.TrnNo and t.TrnDate = m.TrnDate and t.BranchCOde = m.BranchCOde  ," _
                            & "   accounts a,accounttype at,branchmaster br,Customer C " _
-                           & " where a.basetype=" & BaseType.Employee & " and m.branchcode=br.code  and " _
+                           & " where a.basetype=" & BaseTypeEnum.Employee & " and m.branchcode=br.code  and " _
                            & " a.actype=at.code and c.code = a.customernumber  and a.currencycode=at.currencycode" _
                            & " and m.acno=a.acno and m.authorised=1 and    " & GetIsNullForSQL() & "(m.status,0)=0 and (m.type<26 or m.type is null) " _
                       & " and c.empid between " & pFromEmpCode & " and " & pToEmpCode & " and a.actype between " & fromAcType & " and " & toAcType _

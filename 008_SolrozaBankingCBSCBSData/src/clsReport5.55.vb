@@ -37,7 +37,7 @@ Partial Public Class clsReport5
                                    " (select sum(ClearBalance) from accountmaster where acno in (select acno from accounts where societyacno = A.acno and " & GetIsNullForSQL() & "(status,0) <> 9 )) ClearBalance , " & _
                                    "(select count(acno) from accountmaster where acno in (select acno from accounts where societyacno = A.acno and " & GetIsNullForSQL() & "(status,0) <> 9  and " & _
                                         GetIsNullForSQL() & "(ClearBalance,0) <> 0 )) NoOfRecord " & _
-                                   " from Accounts a,AccountMaster AM,LimitAccount LM where  " & GetIsNullForSQL() & "(a.status,0) <> 9 and A.AcNo = AM.AcNo and A.AcNo = LM.AcNo and A.Basetype = " & BaseType.Loans & _
+                                   " from Accounts a,AccountMaster AM,LimitAccount LM where  " & GetIsNullForSQL() & "(a.status,0) <> 9 and A.AcNo = AM.AcNo and A.AcNo = LM.AcNo and A.Basetype = " & BaseTypeEnum.LoanAccounts & _
                                    " and a.AcType between " & pFAcType & " and " & pTAcType)
                     ' "00" means all resolutions. The match ignores case and doubles single quotes
                     ' so the value stays inside the SQL literal.
@@ -52,7 +52,7 @@ Partial Public Class clsReport5
                                        " (select sum(ClearBalance) from accountmaster where acno in (select acno from accounts where acno = A.acno and " & GetIsNullForSQL() & "(status,0) <> 9 )) ClearBalance , " & _
                                        "(select count(acno) from accountmaster where acno in (select acno from accounts where acno = A.acno and " & GetIsNullForSQL() & "(status,0) <> 9  and " & _
                                             GetIsNullForSQL() & "(ClearBalance,0) <> 0 )) NoOfRecord " & _
-                                       " from Accounts a,AccountMaster AM,LimitAccount LM where  " & GetIsNullForSQL() & "(a.status,0) <> 9 and A.AcNo = AM.AcNo and A.AcNo = LM.AcNo and A.Basetype = " & BaseType.Loans & _
+                                       " from Accounts a,AccountMaster AM,LimitAccount LM where  " & GetIsNullForSQL() & "(a.status,0) <> 9 and A.AcNo = AM.AcNo and A.AcNo = LM.AcNo and A.Basetype = " & BaseTypeEnum.LoanAccounts & _
                                        " and a.AcType between " & pFAcType & " and " & pTAcType)
                     If resolutionNo.Trim <> "00" Then
                         mSqlStr.Append(" and UPPER(LM.ResolutionNo)='" & resolutionNo.ToUpper.Trim.Replace("'", "''") & "'")
@@ -255,10 +255,10 @@ Partial Public Class clsReport5
                     ' DirectDistrictBank is 0, and the account's own limit otherwise. Accounts
                     ' with status 9 are kept only when closed on or before the working date.
                     mSqlStr = "select distinct LM.Resolutionno,a.acno,A.Name,A.CustomerNumber,LM.ResolutionDate from   " & _
-                            "(select a.AcNo,A.name,A.CustomerNumber from Accounts a  where A.Basetype = " & BaseType.Loans & " and a.acno between " & pFAcNo & " and " & pTAcNo & " and (a.Status <> 9 or (a.Status=9 and a.ClosingDate <= '" & GetDateStringForSQL(mworkingdate) & "')))   a,Accounts b,limitaccount LM where b.societyacno = a.acno and b.acno =LM.Acno order by a.acno "
+                            "(select a.AcNo,A.name,A.CustomerNumber from Accounts a  where A.Basetype = " & BaseTypeEnum.LoanAccounts & " and a.acno between " & pFAcNo & " and " & pTAcNo & " and (a.Status <> 9 or (a.Status=9 and a.ClosingDate <= '" & GetDateStringForSQL(mworkingdate) & "')))   a,Accounts b,limitaccount LM where b.societyacno = a.acno and b.acno =LM.Acno order by a.acno "
                 Else
                     mSqlStr = "select distinct LM.Resolutionno,a.acno,A.Name,A.CustomerNumber,LM.ResolutionDate from   " & _
-                            "(select a.AcNo,A.name,A.CustomerNumber from Accounts a  where A.Basetype = " & BaseType.Loans & " and a.acno between " & pFAcNo & " and " & pTAcNo & " and (a.Status <> 9 or (a.Status=9 and a.ClosingDate <= '" & GetDateStringForSQL(mworkingdate) & "')))   a,Accounts b,limitaccount LM where b.acno = a.acno and b.acno =LM.Acno order by a.acno "
+                            "(select a.AcNo,A.name,A.CustomerNumber from Accounts a  where A.Basetype = " & BaseTypeEnum.LoanAccounts & " and a.acno between " & pFAcNo & " and " & pTAcNo & " and (a.Status <> 9 or (a.Status=9 and a.ClosingDate <= '" & GetDateStringForSQL(mworkingdate) & "')))   a,Accounts b,limitaccount LM where b.acno = a.acno and b.acno =LM.Acno order by a.acno "
                 End If
 
 

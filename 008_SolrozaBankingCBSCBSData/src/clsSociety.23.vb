@@ -67,7 +67,7 @@ Partial Public Class clsSociety
         Try
             Dim strReqQry As String
             ''Changed for BaseType 6 Society
-            strReqQry = "Select Code as AlphaCode, Name as AccountName, Code From Customer where BaseType = " & BaseType.SOCIETYAC & " Order By Code"
+            strReqQry = "Select Code as AlphaCode, Name as AccountName, Code From Customer where BaseType = " & BaseTypeEnum.SOCIETYAC & " Order By Code"
             Return OpenDataTable(strReqQry, "", True)
         Catch exp As Exception
             Throw LANVOVEXError(exp, "GetSocietyCustomerList", g_modName, True)

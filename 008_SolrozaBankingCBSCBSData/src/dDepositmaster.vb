@@ -98,7 +98,7 @@ Public Class dDepositmaster
             ' whose first four digits are neither pBrCode nor 9999. 3 keeps those whose first four
             ' digits equal pBrCode. 0 applies only the account type range.
             If pInd = 1 Then
-                strSQL = strSQL & " and a.basetype=" & Enums.EnumClass.BaseType.Assets & " and a.acno in (select acno from glpl where accountnature=" & Enums.EnumClass.AccountNatureEnum.ProvisionAC & ")"
+                strSQL = strSQL & " and a.basetype=" & Enums.EnumClass.BaseTypeEnum.Assets & " and a.acno in (select acno from glpl where accountnature=" & Enums.EnumClass.AccountNatureEnum.ProvisionAC & ")"
             End If
             If pInd = 2 Then
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then

@@ -94,14 +94,14 @@ Public Class StandingInstructionJobTests
         Dim cust As Integer = NewCustomer(Br, "ANIL JOSHI")
         Dim source As Double = OpenAccountAt(Br, "ANIL JOSHI", 10, cust, Checker(), True)
         Dim dest As Double = OpenAccountAt(Br, "ANIL JOSHI", 10, cust, Checker(), True)
-        ' A sweep without its source account is refused by the code's check. (Its account checks refuse an
-        ' SB source too: they compare the base type with EnumClass.BaseType.Passbook, a placeholder value 2.)
+        ' A sweep without its source account is refused by the code's check; one from an SB account is valid.
         Dim bad As New bFundsSweeping With {.BranchCode = Br, .DestinationAcno = dest, .MaxAmtForTrf = 5000D,
             .EffectiveFrom = WorkingDate, .ValidUpto = WorkingDate.AddYears(1), .Operator_Renamed = 1}
         Assert.False(bad.IsValid())
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0690") & "|", bad.ErrorStr)
         Dim sweep As New bFundsSweeping With {.BranchCode = Br, .SourceAcno = source, .DestinationAcno = dest, .DestMinBal = 1000D,
             .MaxAmtForTrf = 5000D, .InMultipleOf = 100D, .EffectiveFrom = WorkingDate, .ValidUpto = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(sweep.IsValid(), sweep.ErrorStr)
         Assert.True(sweep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim auto As Integer = CInt(sweep.GetList(source).Rows(0)("Auto"))
         Assert.True(New bFundsSweeping().PassReject(EnumClass.TransactionPassRejectEnum.Pass, auto, Checker()))
