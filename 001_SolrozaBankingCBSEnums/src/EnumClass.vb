@@ -1558,12 +1558,6 @@ Public Class EnumClass
         Deleted
     End Enum
 
-    Public Enum ChequeTypeEnum
-        Transfer
-        Cash
-        Clearing
-    End Enum
-
     Public Enum ChgApplyAmtTypeEnum
         PrevQtr = 1
         AvgMonthly = 5
@@ -4872,8 +4866,7 @@ Public Class EnumClass
         InterBankCredit
         CardCTS
         vDeposit
-        CashPayment
-        LoanInsuranceChg
+        LoanInsuranceChg = 98
         NewLoanLedgerfees
         AmortiseInterestWithChargeCutting
         OCCDiffInterest

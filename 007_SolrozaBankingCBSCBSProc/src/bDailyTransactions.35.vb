@@ -425,7 +425,7 @@ Partial Public Class bDailyTransactions
                 End If
 
                 If mvarCrDr = TransactionNatureEnum.Debit Or mvarCrDr = TransactionNatureEnum.Credit Then
-                    mvarTrnType = TransactionTypeEnum.CashPayment
+                    mvarTrnType = TransactionTypeEnum.CASH
                 End If
 
                 mvarAmount = pcrCurrencyAmt
@@ -530,7 +530,7 @@ Partial Public Class bDailyTransactions
             mvarDepositNumber = 0
             mvarCurrencyCode = gAcCurrency(mvarAcNo)
             mvarCrDr = pCrDr
-            mvarTrnType = EnumClass.TransactionTypeEnum.CashPayment
+            mvarTrnType = EnumClass.TransactionTypeEnum.CASH
             mvarAuthorised = EnumClass.YesNoEnum.Yes
             mvarStatus = 0
             mvarEntryNode = pEntryNode

@@ -392,7 +392,7 @@ Partial Public Class uCleringTransactions
                         .Amount = crTotalRtnClgAmt
                         .VoucherType = VoucherTypesEnum.DebitVoucher
                         .VoucherTakenFrom = ModuleTypesEnum.ClearingModule
-                        .TrnType = TransactionTypeEnum.CashPayment
+                        .TrnType = TransactionTypeEnum.CASH
                         .CrDr = 2
 
                         .Particulars = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0294")

@@ -159,7 +159,7 @@ Partial Public Class uDailyTransactions
                 Else
                     mvarCrDr = TransactionNatureEnum.TransferCredit
                 End If
-                mvarTrnType = ChequeTypeEnum.Transfer
+                mvarTrnType = TransactionTypeEnum.Transfer
                 mvarTrnType = pintTrnType
 
                 If pCrDr = TransactionNatureEnum.TransferCredit Or pCrDr = TransactionNatureEnum.TransferDebit Then mvarScrollID = plgScrollID Else mvarScrollID = 0
@@ -194,9 +194,9 @@ Partial Public Class uDailyTransactions
                     ' Second leg: posted to the transaction-currency nostro with the caller's own
                     ' nature. If that nature is none of the six listed, mvarTrnType keeps
                     ' pintTrnType from the first leg.
-                    mvarAcNo = dblTrnBaseCurrencyNostro : mvarCrDr = pCrDr : If mvarCrDr = TransactionNatureEnum.TransferCredit Or mvarCrDr = TransactionNatureEnum.TransferDebit Then mvarTrnType = ChequeTypeEnum.Transfer
-                    If mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.CashDebit Then mvarTrnType = ChequeTypeEnum.Cash
-                    If mvarCrDr = TransactionNatureEnum.ClearingCredit Or mvarCrDr = TransactionNatureEnum.ClearingDebit Then mvarTrnType = ChequeTypeEnum.Clearing
+                    mvarAcNo = dblTrnBaseCurrencyNostro : mvarCrDr = pCrDr : If mvarCrDr = TransactionNatureEnum.TransferCredit Or mvarCrDr = TransactionNatureEnum.TransferDebit Then mvarTrnType = TransactionTypeEnum.Transfer
+                    If mvarCrDr = TransactionNatureEnum.CashCredit Or mvarCrDr = TransactionNatureEnum.CashDebit Then mvarTrnType = TransactionTypeEnum.CASH
+                    If mvarCrDr = TransactionNatureEnum.ClearingCredit Or mvarCrDr = TransactionNatureEnum.ClearingDebit Then mvarTrnType = TransactionTypeEnum.CLEARING
                     ' The amount is already in the transaction currency, so the rate is 1. A
                     ' currency amount of 100 posts Amount 100 and CurrencyAmount 100.
                     mvarAmount = pcrCurrencyAmt : mvarCurrencyCode = pstrTrnCurrencyCode : mvarCurrencyAmount = mvarAmount : mvarCurrencyRate = 1
@@ -357,7 +357,7 @@ Partial Public Class uDailyTransactions
             mvarCurrencyCode = gAcCurrency(mvarAcNo)
             'cr0510
             mvarCrDr = CType(pCrDr, TransactionNatureEnum)
-            mvarTrnType = ChequeTypeEnum.Cash
+            mvarTrnType = TransactionTypeEnum.CASH
             mvarAuthorised = ChequeStatusEnum.NotCleared
             mvarStatus = 0
             mvarEntryNode = pEntryNode
