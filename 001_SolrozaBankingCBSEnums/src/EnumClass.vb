@@ -341,9 +341,9 @@ Public Class EnumClass
     End Enum
 
     Public Enum ApprovedYesNoEnum
-        APPROVED
-        UNAPPROVED
-        REJECTED
+        APPROVED = 1
+        UNAPPROVED = 0
+        REJECTED = 2
         AUTHORISATIONTRANSACTIONDEFAULTVALUE
     End Enum
 
@@ -985,18 +985,6 @@ Public Class EnumClass
         Purchased
     End Enum
 
-    Public Enum BaseType
-        GL
-        Loans
-        Passbook
-        ODSecured
-        Deposit
-        Bank
-        Employee
-        Assets
-        SOCIETYAC
-    End Enum
-
     Public Enum BaseTypeEnum
         Deposit = 6
         OtherAccount = 1
@@ -1099,6 +1087,10 @@ Public Class EnumClass
         byLoanNatureADPC
         PayOrderAc
         DepositsScheme
+        Passbook
+        ODSecured
+        Employee
+        SOCIETYAC
     End Enum
 
     Public Enum BCPOStatusEnum
@@ -1565,12 +1557,6 @@ Public Class EnumClass
         Deleted
     End Enum
 
-    Public Enum ChequeTypeEnum
-        Transfer
-        Cash
-        Clearing
-    End Enum
-
     Public Enum ChgApplyAmtTypeEnum
         PrevQtr = 1
         AvgMonthly = 5
@@ -1880,8 +1866,8 @@ Public Class EnumClass
     End Enum
 
     Public Enum CRDR
-        Member_Deposits
-        Interest_Received
+        Member_Deposits = 3
+        Interest_Received = 6
     End Enum
 
     Public Enum CRDRIndicatorEnum
@@ -4811,8 +4797,8 @@ Public Class EnumClass
         ttNarration = 26
         LoanCharges
         GL
-        CASH
-        RECEIPT_THROUGH_CASH_INSTRUMENT
+        CASH = 1
+        RECEIPT_THROUGH_CASH_INSTRUMENT = 30
         CASH_CLOSING
         Loan_Amout_withdrawal_Reversal
         PayAgainstLoan
@@ -4830,8 +4816,8 @@ Public Class EnumClass
         acTypeDr
         Credittransfer
         FdExtension
-        CLEARING
-        Int_On_Deposit_Payable
+        CLEARING = 2
+        Int_On_Deposit_Payable = 49
         ChargesGenerated
         InsuranceChargesGenerated
         Int_On_Deposit_Effect
@@ -4879,8 +4865,7 @@ Public Class EnumClass
         InterBankCredit
         CardCTS
         vDeposit
-        CashPayment
-        LoanInsuranceChg
+        LoanInsuranceChg = 98
         NewLoanLedgerfees
         AmortiseInterestWithChargeCutting
         OCCDiffInterest
@@ -6416,8 +6401,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum GetTransType
-        Interest_Debit_Applied
-        Transfer_to_Applied_Accounts
+        Transfer_to_Applied_Accounts = 1
     End Enum
 
     Public Enum AccountTrnTypeEnum
