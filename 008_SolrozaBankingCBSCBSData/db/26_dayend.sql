@@ -302,12 +302,6 @@ CREATE TABLE ClearingTransactions (
   Status tinyint
 )
 GO
-IF OBJECT_ID('DepositTransactions') IS NULL
-CREATE TABLE DepositTransactions (
-  AcNo numeric(18,0),
-  DepositNumber smallint
-)
-GO
 IF OBJECT_ID('DepositTrn') IS NULL
 CREATE TABLE DepositTrn (
   AcNo numeric(18,0),
