@@ -1299,6 +1299,9 @@ CREATE TABLE AcTypeConstitutionMapping (
   AcType smallint,
   CurrencyCode varchar(10),
   ConstitutionCode smallint,
+  Operator int,
+  EntryDate datetime,
+  Status smallint,
   PRIMARY KEY (Auto)
 )
 GO
