@@ -1132,9 +1132,10 @@ CREATE TABLE CustomerKYCPara (
   TableCode smallint, FieldCode smallint, FieldDescr varchar(100), Mandatary int, CustBaseType smallint
 )
 GO
--- Employees retired (dCustomer).
+-- Employees retired (dCustomer.MareEmployeeAsRetire; Auto numbered by the server, as the code sets it on Oracle only).
 CREATE TABLE EmployeeRetireHistory (
-  RetireReason varchar(500), CustNo int, EmpID varchar(50), WorkingDate datetime, Node smallint, Opr smallint
+  RetireReason varchar(500), CustNo int, EmpID varchar(50), WorkingDate datetime, Node smallint, Opr smallint,
+  Auto int IDENTITY(1,1) NOT NULL, EntryTime datetime, Status smallint, PRIMARY KEY (Auto)
 )
 GO
 -- Remarks on a customer (dCustomerRemarks).
