@@ -320,11 +320,15 @@ CREATE TABLE PasswordReqMaster (
   PRIMARY KEY (SubCode)
 )
 GO
--- Earlier passwords of a user (dUsers checks the last ones on a change).
+-- Earlier passwords of a user (dUsers checks the last ones on a change; AddInPasswordHistory sets Auto on
+-- Oracle only, so the server numbers it).
 CREATE TABLE PasswordHistory (
+  Auto int IDENTITY(1,1) NOT NULL,
   UserId varchar(20),
   OldPassword varchar(100),
-  ChangeDate datetime
+  NewPassword varchar(100),
+  ChangeDate datetime,
+  PRIMARY KEY (Auto)
 )
 GO
 -- Password resets asked for and done (dUserForgetPassword; numbered by the server).
@@ -389,7 +393,8 @@ GO
 -- The menu reports read each menu's name from MenuList_Net itself (ClsReport1/2, ClsReportHO).
 ALTER TABLE MenuList_Net ADD FunctionName varchar(100)
 GO
--- Users disabled after wrong passwords (dUsers.AddInUsersDisableHistory numbers AutoNo).
+-- Users disabled after wrong passwords (dUsers.AddInUsersDisableHistory numbers AutoNo), and those
+-- DisableInActiveUsers disables for want of use, with their login times.
 CREATE TABLE UsersDisableHistory (
   AutoNo int NOT NULL,
   AlphaCode varchar(20),
@@ -397,6 +402,11 @@ CREATE TABLE UsersDisableHistory (
   NodeAddress varchar(100),
   EntryDate datetime,
   EntryTime datetime,
+  LogIn datetime,
+  LogOut datetime,
+  CreationDate datetime,
+  FromDayBegin smallint,
+  Opr int,
   PRIMARY KEY (AutoNo)
 )
 GO
