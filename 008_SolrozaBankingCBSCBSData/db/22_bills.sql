@@ -794,14 +794,17 @@ CREATE TABLE OCCBankMaster (
   PRIMARY KEY (BankCode)
 )
 GO
--- Excess days of an OCC bill carried into the next year (bocc.AddDataToProvTable).
+-- Excess days of an OCC bill carried into the next year (bocc.AddDataToProvTable; docc.InsertUpdateNxtYrInt
+-- numbers Auto).
 CREATE TABLE NextYearBillInt (
+  Auto int NOT NULL,
   BillNo int,
   BillCtrlType smallint,
   BillYear int,
   NoOfDaysInExcess int,
   ExcessAmount money,
-  YearEndDate datetime
+  YearEndDate datetime,
+  PRIMARY KEY (Auto)
 )
 GO
 -- Outward cheques/bills for collection (bocc.FillRs writes these columns; docc reads a bill by type,
