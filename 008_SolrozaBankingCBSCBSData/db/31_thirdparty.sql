@@ -605,6 +605,40 @@ CREATE TABLE InsuranceAcMapping (
   PRIMARY KEY (Auto)
 )
 GO
+-- The products themselves (bThirdPartyProductMaster through dThirdPartyProductMaster, numbered on Code and saved
+-- through UpdateDataTable; its GetList filters on SubType): the columns 25_closure.sql's stand-in of it (Acno) lacks,
+-- and its key.
+ALTER TABLE ThirdPartyProductMaster ADD
+  Code int NOT NULL,
+  Descriptioin varchar(100),
+  ShortName varchar(20),
+  MinPrinAmt money,
+  MaxPrinAmt money,
+  PrinInMultiple money,
+  MinRecAmt money,
+  MaxRecAmt money,
+  RecInMultiple money,
+  MinRate decimal(9,4),
+  MaxRate decimal(9,4),
+  RateInMultiple decimal(9,4),
+  MinUnit int,
+  MaxUnit int,
+  UnitInMultiple int,
+  PeriodID smallint,
+  MinPeriod int,
+  MaxPeriod int,
+  PeriodInMultiple int,
+  UserId int,
+  Status smallint,
+  Authorised smallint,
+  TppType smallint,
+  BrokerRequired smallint,
+  BrokerCommRate decimal(9,4),
+  BrokerCommPLAcNo numeric(18,0),
+  SubType smallint
+GO
+ALTER TABLE ThirdPartyProductMaster ADD PRIMARY KEY (Code)
+GO
 -- Bullion categories (dBullionRates.GetBullionCategoryList by BullionType; ClsReport2 looks a purity
 -- description up by Code).
 CREATE TABLE BullionCategories (
