@@ -8,7 +8,7 @@ Public Class dPasswordReqMaster
     Inherits DataCommon
 
     Protected Shadows Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dPassingLevel"
-    Protected Shadows Const TableName As String = "PassingLevel_Net"
+    Protected Shadows Const TableName As String = "PasswordReqMaster"
 
     Public Function GetRecord(ByVal pSubCode As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
         Try
