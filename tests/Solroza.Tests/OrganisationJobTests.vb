@@ -91,6 +91,16 @@ Public Class OrganisationJobTests
         Assert.False(menus.IsFunctionAllow(4S, 101))
         Assert.Equal(1, menus.GetAllMenus(4, EnumClass.BranchTypeEnum.BranchYN).Rows.Count)
         Assert.Equal("USER MASTER", menus.GetAllMenus(3, EnumClass.BranchTypeEnum.BranchYN).Select("Code = 2")(0)("FunctionName"))
+
+        ' A function of the user master that asks for a password (a new sub code each run), saved and read back.
+        Dim subCode As Integer = 7001 + New bPasswordReqMaster().GetList().Rows.Count
+        Assert.True(New bPasswordReqMaster With {.MenuGroup = 3, .Code = 2, .SubCode = subCode, .FunctionOption = "TELLER" & no}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim req As New bPasswordReqMaster
+        Assert.True(req.GetRecord(subCode))
+        Assert.Equal("TELLER" & no, req.FunctionOption)
+        ' The teller's password change kept in its history, old and new.
+        Assert.True(teller.AddInPasswordHistory("teller" & no, "Teller@123", "Teller@124", #12/14/2026#))
+        Assert.Equal(1, Rows("select newpassword from passwordhistory where userid='teller" & no & "' and newpassword is not null").Rows.Count)
     End Sub
 
     ' The code of the master row of that name in the list, entered first when missing.
