@@ -38,6 +38,15 @@ Public Class ThirdPartyJobTests
         End If
         Assert.Equal(1, scheme.GetList(Insurer, EnumClass.myListOptions.ByDescr).Rows.Count)
 
+        ' A bond sold for others, its limits saved and read back by the code it is numbered with.
+        Dim bond As New bThirdPartyProductMaster With {.Descriptioin = "J31 BOND", .ShortName = "BOND", .MinPrinAmt = 1000D, .MaxPrinAmt = 100000D,
+            .MinRate = 7.5D, .Authorised = 1}
+        Assert.True(bond.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim product As New bThirdPartyProductMaster
+        Assert.True(product.GetRecord(bond.Code))
+        Assert.Equal("J31 BOND", product.Descriptioin)
+        Assert.Equal(100000D, product.MaxPrinAmt)
+
         ' The holder's SB account, funded with 5000.
         Dim sb As Double = SharesJobTests.OpenAccount("MEERA NAIR", 10, Br)
         GovernmentJobTests.Transfer(Br, FundHead, sb, 5000D, "J31 FUNDING")
