@@ -155,7 +155,7 @@ Partial Public Class Engine
         "SELECT c.relname::varchar(128) COLLATE tsql.ci AS name, c.oid::int AS id, (CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::char(2) COLLATE tsql.ci AS xtype, " &
         "(CASE c.relkind WHEN 'v' THEN 'V' ELSE 'U' END)::char(2) COLLATE tsql.ci AS type, 1::smallint AS uid, 0 AS parent_obj, localtimestamp(3) AS crdate " &
         "FROM pg_class c JOIN pg_namespace s ON s.oid = c.relnamespace WHERE c.relkind IN ('r','v','p','m','f') " &
-        "AND s.nspname NOT IN ('pg_catalog','information_schema','tsql') AND s.nspname NOT LIKE 'pg_toast%' AND (s.nspname NOT LIKE 'pg_temp%' OR s.oid = pg_my_temp_schema()) " &
+        "AND s.nspname NOT IN ('pg_catalog','information_schema','tsql') AND s.nspname NOT LIKE 'pg_toast%' AND s.nspname NOT LIKE 'pg_temp%' " &
         "UNION ALL SELECT name::varchar(128) COLLATE tsql.ci, id, type COLLATE tsql.ci, type COLLATE tsql.ci, 1::smallint, 0, crdate FROM tsql.procs",
         "CREATE OR REPLACE FUNCTION public.object_id(p text) RETURNS int LANGUAGE sql STABLE AS $f$ " &
         "SELECT COALESCE((SELECT c.oid::int FROM pg_class c WHERE c.relname IN (x.n, lower(x.n)) AND c.relkind IN ('r','v','p','m','f') AND pg_table_is_visible(c.oid) LIMIT 1), " &
