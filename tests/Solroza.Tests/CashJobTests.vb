@@ -208,7 +208,7 @@ Public Class CashJobTests
 
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
     ' and the drawer opened with 10 notes of 100; all entered once and re-used.
-    Private Shared Function OpenTeller(ByVal alpha As String, ByRef terminal As Short) As Integer
+    Friend Shared Function OpenTeller(ByVal alpha As String, ByRef terminal As Short) As Integer
         Dim branch As New bBranchMaster
         Assert.True(branch.GetRecord(1001))
         If branch.CashierWindowOption <> EnumClass.CashierWindowEnumClass.LivewithCashReg Then
@@ -253,7 +253,7 @@ Public Class CashJobTests
 
     ' A cash receipt (option 1) or payment (option 2) at the teller's counter with its daily voucher,
     ' as the client fills them after the account check.
-    Private Shared Function CashEntry(ByVal teller As Integer, ByVal terminal As Short, ByVal acno As Double,
+    Friend Shared Function CashEntry(ByVal teller As Integer, ByVal terminal As Short, ByVal acno As Double,
                                       ByVal optionId As EnumClass.eReceiptPayment, ByVal amount As Decimal) As bCashierTransactions
         ' The voucher is a cash credit (1) or cash debit (4); the drawer reads receipts and payments under
         ' the names this class compares with.
