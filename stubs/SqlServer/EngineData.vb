@@ -625,7 +625,9 @@ Partial Public Class Engine
                     Return If(m.Success, m.Groups(1).Value, "")
                 End Function
         Select Case pe.SqlState
-            Case "42P01" : Return New TdsException("Invalid object name '" & q("relation ""(.+?)""") & "'.", 208)
+            Case "42P01"
+                If pe.MessageText.StartsWith("table ") Then Return New TdsException("Cannot drop the table '" & q("table ""(.+?)""") & "', because it does not exist or you do not have permission.", 3701)
+                Return New TdsException("Invalid object name '" & q("relation ""(.+?)""") & "'.", 208)
             Case "42703" : Return New TdsException("Invalid column name '" & q("column ""?([^"" ]+?)""? (?:of relation .* )?does not exist") & "'.", 207)
             Case "23505"
                 Dim pk = If(pe.ConstraintName, "").EndsWith("_pkey")
