@@ -4666,8 +4666,8 @@ Public Class EnumClass
         DebitCheque
         bnException
         DebitRenewal
-        CashAvailable
-        MiscCredits
+        CashAvailable = 4
+        MiscCredits = 54
         InterestCredited
         InternalDebits
         SuspenseCredits
