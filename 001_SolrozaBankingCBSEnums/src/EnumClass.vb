@@ -4690,8 +4690,8 @@ Public Class EnumClass
         DebitPayment
         CreditReceipt
         CreditContraReceipt
-        CreditTransferReveral
-        CreditPayment
+        CreditTransferReveral = 3
+        CreditPayment = 78
         DebitTransferReversal
         CreditTransferTo
         DebitTransferTo
