@@ -4630,8 +4630,8 @@ Public Class EnumClass
         Dbcr
         Receipt
         Payment
-        CashDeposit
-        ClearingVoucherEntry
+        CashDeposit = 1
+        ClearingVoucherEntry = 18
         TransferCredit
         PartTrn
         OutWardSecond

@@ -178,10 +178,12 @@ Public Class ReturnsJobTests
         Dim posted As New bCMSDailyCollection
         Assert.True(posted.GetRecord(batches(0)))
         Assert.Equal(2S, posted.CashStatus)
-        Dim vouchers As DataTable = Rows("select d.amount, d.type from cmscollectiontrans c, dailytransactions d where c.batchid = " & batches(0) &
+        Dim vouchers As DataTable = Rows("select d.amount, d.type, d.crdr from cmscollectiontrans c, dailytransactions d where c.batchid = " & batches(0) &
             " and c.authorised = 1 and d.auto = c.dailyauto and d.branchcode = 1001 and d.trndate = c.trndate and d.acno = " & corporate)
         Assert.Equal(4, vouchers.Rows.Count)
         Assert.Equal(10000D, vouchers.Rows.Cast(Of DataRow).Sum(Function(r) CDec(r("amount"))))
+        ' Each is a cash credit (CrDr 1) to the corporate account.
+        Assert.All(vouchers.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("crdr"))))
     End Sub
 
     <Fact>
