@@ -4710,9 +4710,9 @@ Public Class EnumClass
         tNatureClearingIW
         NonFundBased_OTC_DebitMarketAmt
         NonFundBased_OTC_CreditDueTo
-        WithdrawalByTransfer
-        DepositByTransfer
-        tnfCredit
+        WithdrawalByTransfer = 6
+        DepositByTransfer = 3
+        tnfCredit = 99
         tnfDebit
         DebitByBCPO
         CreditByBCP
