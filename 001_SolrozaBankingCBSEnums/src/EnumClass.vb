@@ -4657,8 +4657,8 @@ Public Class EnumClass
         Both
         TransferContra
         BankCharges
-        Withdrawal
-        ChequeWithdrawal
+        Withdrawal = 4
+        ChequeWithdrawal = 45
         ChequeDeposit
         Deposit
         Cheque

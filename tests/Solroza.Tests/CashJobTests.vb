@@ -93,6 +93,13 @@ Public Class CashJobTests
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(300D, ac.AccountMaster.ClearBalance)
 
+        ' A withdrawal by token 801 rejected by the officer gives the token back.
+        Dim dropped As bDailyTransactions = Withdrawal(sb, 100D, teller, "801")
+        Assert.False(New bDailyTransactions().IsValidTokenForTrn(1001, "801"))
+        Dim rejecter As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(rejecter.RejectTrn(1001, dropped.TrnAuto, EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
+        Assert.True(New bDailyTransactions().IsValidTokenForTrn(1001, "801"))
+
         ' A withdrawal of 5000 over the 300 left is not passed: the shortfall comes first.
         Dim over As bDailyTransactions = Withdrawal(sb, 5000D, teller, "")
         Dim refuse As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
