@@ -274,8 +274,9 @@ Partial Public Class bDailyTransactions
 			' entry's originating legs (CBSClearing: bIBITTransactions.GenerateVoucher), an inward
 			' RTGS file's batch pair (ExceptionalTransfer: the web service's PostInwardFile), a teller's
 			' counter entries not diverted for passing (BATCHSETTLEMENT: bCashierTransactions.
-			' UpdateDailyTransactions) and the teller GL leg (Slave: GenerateTellerAcEntry); Modify takes
-			' the unauthorised path. Any other case returns True unchanged.
+			' UpdateDailyTransactions), the teller GL leg (Slave: GenerateTellerAcEntry) and a CMS cash
+			' batch's credits (CashierMovement: bCMSCollectionTrans.GenerateCashTransactions, at the
+			' batch's pass); Modify takes the unauthorised path. Any other case returns True unchanged.
 			If (TrnProcessType = TransProcessEnum.Authorisation _
 				Or TrnProcessType = TransProcessEnum.ImmediateAuthorise _
 				Or TrnProcessType = TransProcessEnum.AccountClosing _
@@ -287,7 +288,7 @@ Partial Public Class bDailyTransactions
 					Or TrnProcessType = TransProcessEnum.OtherTransactions Or TrnProcessType = TransProcessEnum.SystemProcess _
 					Or TrnProcessType = TransProcessEnum.BackOffice Or TrnProcessType = TransProcessEnum.CBSClearing _
 					Or TrnProcessType = TransProcessEnum.ExceptionalTransfer Or TrnProcessType = TransProcessEnum.BATCHSETTLEMENT _
-					Or TrnProcessType = TransProcessEnum.Slave) And mvarAuthorised = 1)) And mvarStatus = 0 Then
+					Or TrnProcessType = TransProcessEnum.Slave Or TrnProcessType = TransProcessEnum.CashierMovement) And mvarAuthorised = 1)) And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeAuthorised()
 			ElseIf TrnProcessType = TransProcessEnum.Modification And mvarStatus = 0 Then
 				Status = UpdateAccountsInsertModeUnAuthorised()

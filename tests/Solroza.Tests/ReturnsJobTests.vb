@@ -172,6 +172,8 @@ Public Class ReturnsJobTests
                 .Amount = 2500D, .Particulars = "CMS CASH " & i, .OPR = 1, .EntryNode = 3, .EntryTime = Now}
             Assert.True(e.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Next
+        Dim head As Double = CDbl(Rows("select glaccountnumber from accounttype where code = 10 and currencycode = 'INR'").Rows(0)(0))
+        Dim head0 As Decimal = Balance(head, True)
         Dim cms As New bCMSCollectionTrans
         Assert.True(cms.SaveBatch(batches(0), EnumClass.BookingTrnTypeEnum.Cash), cms.ErrorStr)
         Assert.True(cms.PassRejectBatch(1, batches(0), EnumClass.BookingTrnTypeEnum.Cash, 2, 4, Now), cms.ErrorStr)
@@ -182,8 +184,10 @@ Public Class ReturnsJobTests
             " and c.authorised = 1 and d.auto = c.dailyauto and d.branchcode = 1001 and d.trndate = c.trndate and d.acno = " & corporate)
         Assert.Equal(4, vouchers.Rows.Count)
         Assert.Equal(10000D, vouchers.Rows.Cast(Of DataRow).Sum(Function(r) CDec(r("amount"))))
-        ' Each is a cash credit (CrDr 1) to the corporate account.
+        ' Each is a cash credit (CrDr 1) to the corporate account, which the pass moves with its control head.
         Assert.All(vouchers.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("crdr"))))
+        Assert.Equal(10000D, Balance(corporate))
+        Assert.Equal(head0 + 10000D, Balance(head, True))
     End Sub
 
     <Fact>
