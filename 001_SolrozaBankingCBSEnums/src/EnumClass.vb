@@ -4376,7 +4376,7 @@ Public Class EnumClass
         SpecialDeposit = 12
         FixedDeposit = 6
         LoanAgainstDeposit
-        SbPassbook
+        SbPassbook = 2
         CaPassbook
         CcOverdraft
         Overdraft
