@@ -4377,7 +4377,7 @@ Public Class EnumClass
         FixedDeposit = 6
         LoanAgainstDeposit
         SbPassbook = 2
-        CaPassbook
+        CaPassbook = 3
         CcOverdraft
         Overdraft
     End Enum
