@@ -4378,7 +4378,7 @@ Public Class EnumClass
         LoanAgainstDeposit
         SbPassbook = 2
         CaPassbook = 3
-        CcOverdraft
+        CcOverdraft = 4
         Overdraft
     End Enum
 
