@@ -4477,7 +4477,7 @@ Public Class EnumClass
     End Enum
 
     Public Enum SubAcTypeIND
-        GoldLoan
+        GoldLoan = 1
         Guarantee
         ACTOD
         ACTL
