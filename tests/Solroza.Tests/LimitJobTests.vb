@@ -78,17 +78,15 @@ Public Class LimitJobTests
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(50000D, lineBack.UsedAmount)
 
-        ' 30000 within the drawing power passes; 30000 more would overdraw it and is refused.
+        ' 30000 within the drawing power passes; 30000 more would overdraw it and is refused as it is entered.
         Dim within As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(within.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, LoanJobTests.Transfer(adv, sb, 30000D), LoanJobTests.Br), within.ErrorStr)
-        Dim beyond As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-        Dim scroll As Integer = LoanJobTests.Transfer(adv, sb, 30000D)
-        Assert.False(beyond.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, scroll, LoanJobTests.Br))
+        Dim beyond As bDailyTransactions = Voucher(LoanJobTests.Br, adv, EnumClass.TransactionNatureEnum.TransferDebit, 30000D, "J19 LOAN")
+        Assert.False(beyond.IsValid())
         ' The code's own balance-short message names the 6000 the debit lacks.
-        Assert.StartsWith(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "6000.00") & "|", beyond.ErrorStr)
+        Assert.Contains(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "6000.00") & "|", beyond.ErrorStr)
         Assert.True(ac.GetRecord(adv))
         Assert.Equal(-30000D, ac.AccountMaster.ClearBalance)
-        Assert.True(New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, scroll, LoanJobTests.Br))
 
         ' The gold's value (field 99) in the limit's security data is revalued from 60000 to 70000; its
         ' enterer can't pass the revision; another supervisor's pass moves the security data, and the limit
