@@ -90,6 +90,11 @@ Public Class PostingJobTests
         Dim autho As New bDailyTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
         Assert.Equal(250D, Balance(acno))
+        ' A transfer debit beyond the balance is refused as short by 8750.
+        Dim over As bDailyTransactions = Voucher(1001, acno, EnumClass.TransactionNatureEnum.TransferDebit, 9000D, "J07 SB TRANSFER")
+        Assert.False(over.IsValid())
+        Assert.Contains(String.Format(over.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "8750.00"), over.ErrorStr)
+        Assert.False(over.IsValidForBalanceShort())
     End Sub
 
     <Fact>
