@@ -4379,7 +4379,7 @@ Public Class EnumClass
         SbPassbook = 2
         CaPassbook = 3
         CcOverdraft = 4
-        Overdraft
+        Overdraft = 11
     End Enum
 
     Public Enum ScreenStatusEnum
