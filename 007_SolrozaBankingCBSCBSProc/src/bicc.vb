@@ -1155,8 +1155,8 @@ Public Class bicc
                         .Item("OCCNumber") = IIf(OCCNumber = 0, System.DBNull.Value, OCCNumber)
                         .Item("OCCYear") = IIf(OCCYear = 0, System.DBNull.Value, OCCYear)
                         .Item("remtremark") = IIf(remtremark = "", System.DBNull.Value, remtremark)
-                        ' Only the literal operation type 1 also stamps the entry status, the
-                        ' batch and the cheque alpha.
+                        ' The booking (operation type 1, ICCBooking) also stamps the entry status,
+                        ' the batch and the cheque alpha.
                         If OperationType = 1 Then
                             .Item("iccindicator") = vcStatusEntry
                             .Item("BatchID") = mvarBatchID
