@@ -1520,10 +1520,6 @@ Public Class EnumClass
         Cancelled = 9
     End Enum
 
-    Public Enum ChequeBooksIndicator
-        Removed = 9
-    End Enum
-
     Public Enum ChequeBookStatusEnum
         ChequeLost
         ChequePosted

@@ -1084,7 +1084,7 @@ Public Class bStopPayment
             Else
 
                 For Each dr In rsLocChequeNo.Rows
-                    If CDbl(dr("Indicator").ToString()) = CInt(EnumClass.ChequeBooksIndicator.Removed) Then
+                    If CDbl(dr("Indicator").ToString()) = CInt(EnumClass.ChequeBookIndicatorEnum.Cancelled) Then
                         IsValid = False
                         ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1391"), dr("ChequeNumber")) & vbCrLf
                     End If
