@@ -185,8 +185,6 @@ IF OBJECT_ID('OffLineTransactions') IS NULL CREATE TABLE OffLineTransactions (Ac
 GO
 IF OBJECT_ID('QISTransaction') IS NULL CREATE TABLE QISTransaction (Acno numeric(18,0))
 GO
-IF OBJECT_ID('ThirdPartyProductMaster') IS NULL CREATE TABLE ThirdPartyProductMaster (Acno numeric(18,0))
-GO
 
 -- Documents not received for a loan limit (dDocumentNotRecvLog).
 CREATE TABLE DocumentNotRecvLog (

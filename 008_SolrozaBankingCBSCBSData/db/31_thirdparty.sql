@@ -606,9 +606,9 @@ CREATE TABLE InsuranceAcMapping (
 )
 GO
 -- The products themselves (bThirdPartyProductMaster through dThirdPartyProductMaster, numbered on Code and saved
--- through UpdateDataTable; its GetList filters on SubType): the columns 25_closure.sql's stand-in of it (Acno) lacks,
--- and its key.
-ALTER TABLE ThirdPartyProductMaster ADD
+-- through UpdateDataTable; its GetList filters on SubType), with the Acno the account closure's transfer repoints.
+CREATE TABLE ThirdPartyProductMaster (
+  Acno numeric(18,0),
   Code int NOT NULL,
   Descriptioin varchar(100),
   ShortName varchar(20),
@@ -635,9 +635,9 @@ ALTER TABLE ThirdPartyProductMaster ADD
   BrokerRequired smallint,
   BrokerCommRate decimal(9,4),
   BrokerCommPLAcNo numeric(18,0),
-  SubType smallint
-GO
-ALTER TABLE ThirdPartyProductMaster ADD PRIMARY KEY (Code)
+  SubType smallint,
+  PRIMARY KEY (Code)
+)
 GO
 -- Bullion categories (dBullionRates.GetBullionCategoryList by BullionType; ClsReport2 looks a purity
 -- description up by Code).
