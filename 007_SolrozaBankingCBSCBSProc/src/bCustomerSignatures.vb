@@ -361,6 +361,8 @@ Public Class bCustomerSignatures
     Public Function Pass(pCustNo As Int32) As Boolean
         Try
             Dim objDatCustomerSignatures As New dCustomerSignatures
+            objDatCustomerSignatures.Pass(pCustNo, Supervisor, AuthoNode)
+            Return True
         Catch myError As Exception
             Throw LANVOVEXError(myError, "Pass", g_modName)
         End Try

@@ -33,8 +33,7 @@ Public Class CustomerJobTests
             Assert.True(sign.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
 
             Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, #12/14/2026#))
-            sign.Authorised = 1 : sign.Supervisor = 2 : sign.AuthoNode = 3
-            Assert.True(sign.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            Assert.True(New bCustomerSignatures With {.Supervisor = 2, .AuthoNode = 3}.Pass(no))
 
             Dim check As New bCustomer
             Assert.True(check.GetRecord(no))
@@ -49,6 +48,7 @@ Public Class CustomerJobTests
             Dim signBack As New bCustomerSignatures
             Assert.True(signBack.GetRecord(no))
             Assert.Equal(1S, signBack.Authorised)
+            Assert.Equal(2, signBack.Supervisor)
             Assert.Equal(image, signBack.Sign)
             Assert.Equal(image.Reverse().ToArray(), signBack.Photo)
 
