@@ -699,7 +699,8 @@ GO
 
 -- Starting rows: account types the code only reads (no class inserts an AccountType row).
 -- Type 1 holds the GL heads and type 2 the PL heads (account number BBBB TTT NNNNNN, BaseType 1);
--- type 10 is savings (BaseType 2) for the J04 scenario, its control head 9999001005001 (09_startdata.sql);
+-- type 10 is savings (BaseType 2) for the J04 scenario, its control head 9999001005001 (09_startdata.sql),
+-- taking in its new-account period (the opening day) entries of up to 10 lakh each way, cash or other;
 -- GL/PL also in USD for a second currency.
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
   (1, 'INR', 1, 'GENERAL LEDGER', 'GL'),
@@ -707,8 +708,9 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) V
   (1, 'USD', 1, 'GENERAL LEDGER USD', 'GLUSD'),
   (2, 'USD', 1, 'PROFIT AND LOSS USD', 'PLUSD')
 GO
-INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, GLAccountNumber) VALUES
-  (10, 'INR', 2, 'SAVINGS BANK', 'SB', 9999001005001)
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, GLAccountNumber,
+  CrCashTrnsLimit, CrOtherLimit, DrCashTrnsLimit, DrOtherLimit) VALUES
+  (10, 'INR', 2, 'SAVINGS BANK', 'SB', 9999001005001, 1000000, 1000000, 1000000, 1000000)
 GO
 -- Transaction types the vouchers use: 1 cash, 2 clearing, 3 transfer.
 INSERT INTO TransactionType (Code, Name, Cash, Clearing, Transfer, AdviceFlag) VALUES

@@ -120,9 +120,11 @@ CREATE TABLE AcTypeTransfer (
 )
 GO
 
--- A second savings type (11) an SB account may be moved to; its first entry comes by transfer.
-INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, FirstEntryTrfAllowed) VALUES
-  (11, 'INR', 2, 'SAVINGS BANK STAFF', 'SBS', 1)
+-- A second savings type (11) an SB account may be moved to; its first entry comes by transfer, and in
+-- its new-account period it takes entries of up to 10 lakh each way, as type 10.
+INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, FirstEntryTrfAllowed,
+  CrCashTrnsLimit, CrOtherLimit, DrCashTrnsLimit, DrOtherLimit) VALUES
+  (11, 'INR', 2, 'SAVINGS BANK STAFF', 'SBS', 1, 1000000, 1000000, 1000000, 1000000)
 GO
 
 -- What the transfer repoints from the old number to the new (bAcTypeTransfer.UprateOtherTables):

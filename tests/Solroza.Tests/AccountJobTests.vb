@@ -6,8 +6,9 @@ Imports Solroza.Banking.CBS.Enums
 ' customers, an SB account (type 10) for the first with the second as joint holder and a nominee,
 ' passed by a second user, read back with balance 0; a second account, then frozen for 500; a joint
 ' holder who is the account's own customer refused. The first account, credited 1000 by a transfer
-' from a GL head, takes a lien of 400 (one over the rest refused), a stop payment on two cheque
-' leaves, and a change of its account master written to the change history.
+' from a GL head, takes a lien of 400 (one over the rest refused); credited 10 lakh more, it takes on its
+' opening day a debit of 10 lakh, not one over; then a stop payment on two cheque leaves, and a change of
+' its account master written to the change history.
 Public Class AccountJobTests
 
     <Fact>
@@ -145,6 +146,13 @@ Public Class AccountJobTests
         Dim over As New bLien With {.BranchCode = 1001, .AcNo = first.AcNo, .Amount = 700D}
         Assert.False(over.IsValid())
         Assert.Equal(over.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1014") & "|", over.ErrorStr)
+        ' On its opening day (its new-account period) it takes a debit of up to its type's 10 lakh, not one over.
+        Credit(first.AcNo, 1000000D)
+        Dim big As bDailyTransactions = Voucher(1001, first.AcNo, EnumClass.TransactionNatureEnum.TransferDebit, 1000000D, "J06 TRANSFER")
+        Assert.True(big.IsValid(), big.ErrorStr)
+        big = Voucher(1001, first.AcNo, EnumClass.TransactionNatureEnum.TransferDebit, 1000001D, "J06 TRANSFER")
+        Assert.False(big.IsValid())
+        Assert.StartsWith(big.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0350") & "|", big.ErrorStr)
 
         ' A cheque book of 10 leaves; leaves 2 and 3 stopped and the stop passed.
         Dim book As New bChequeBook With {.BranchCode = 1001, .Acno = first.AcNo, .ChequeAlpha = "SB", .ChequeNumber = 101, .Pages = 10,
@@ -182,7 +190,7 @@ Public Class AccountJobTests
         Const head As Double = 9999001000706
         CreatePostingProcedures()
         OpenHead(head, "J06 TRANSFER DEBITS")
-        SetPassingLimit(9, 100000D)
+        SetPassingLimit(9, Math.Max(amount, 100000D))
 
         Dim dr As bDailyTransactions = Voucher(1001, head, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J06 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)

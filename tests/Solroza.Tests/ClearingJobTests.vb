@@ -259,11 +259,11 @@ Public Class ClearingJobTests
             End If
             Assert.True(pl.InsertUpdateRecord())
         End If
-        ' Savings accounts take their first entry, and a new account's credits up to 10 lakh, by clearing.
+        ' Savings accounts take their first entry by clearing.
         Dim sb As New bAccountType
         Assert.True(sb.GetRecord(10, "INR"))
-        If sb.FirstEntryClgAllowed <> 1 OrElse sb.CrOtherLimit < 1000000D Then
-            sb.FirstEntryClgAllowed = 1 : sb.CrOtherLimit = 1000000D
+        If sb.FirstEntryClgAllowed <> 1 Then
+            sb.FirstEntryClgAllowed = 1
             Assert.True(sb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End If
         Return Checker()

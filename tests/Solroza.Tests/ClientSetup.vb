@@ -86,15 +86,14 @@ Friend Module ClientSetup
         Assert.True(b.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
-    ' Accounts of the type (savings, 10, unless given) may take their first entry by transfer, and in their
-    ' new-account period (the opening day is in it when none is set) cash and transfer entries up to 10 lakh:
-    ' bDailyTransactions.IsValid weighs an SB or CA entry then against the type's limits (none set: 0), a
-    ' credit of CrDr 1 or 3 against CrCashTrnsLimit, a debit of 4 or 6 against DrCashTrnsLimit.
+    ' Accounts of the type (savings, 10, unless given) may take their first entry by transfer:
+    ' bDailyTransactions.IsValid refuses an SB or CA account's first entry by a way its type does not allow
+    ' (none set: 0).
     Public Sub FirstEntryByTransfer(Optional ByVal acType As Short = 10)
         Dim t As New bAccountType
         Assert.True(t.GetRecord(acType, "INR"))
-        If t.FirstEntryTrfAllowed = 1 AndAlso t.CrCashTrnsLimit >= 1000000D AndAlso t.DrCashTrnsLimit >= 1000000D Then Return
-        t.FirstEntryTrfAllowed = 1 : t.CrCashTrnsLimit = 1000000D : t.DrCashTrnsLimit = 1000000D
+        If t.FirstEntryTrfAllowed = 1 Then Return
+        t.FirstEntryTrfAllowed = 1
         Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
     End Sub
 
