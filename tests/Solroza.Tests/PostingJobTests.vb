@@ -86,9 +86,7 @@ Public Class PostingJobTests
         cr.TDBatchNumber = dr.TDBatchNumber
         Assert.True(cr.IsValid(), cr.ErrorStr)
         ' Opened today, the account is within its new account period: a warning, not a refusal.
-        Dim newAc As String = cr.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0053")
-        Assert.Equal("Account is within its new account period.", newAc)
-        Assert.Contains(newAc & "|", cr.WarningMessages)
+        Assert.Contains("Account is within its new account period.|", cr.WarningMessages)
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Assert.Equal(0D, Balance(acno))
         Dim autho As New bDailyTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
