@@ -409,8 +409,9 @@ PROC_EXIT:
                 mSqlCmd.Parameters.Add("p_TableName", OracleType.VarChar).Value = mTableName
                 mSqlCmd.Parameters.Add("p_tobranchcode", OracleType.Number).Value = mToBrCode
                 mSqlCmd.Parameters.Add("io_cv1", OracleType.Cursor).Direction = ParameterDirection.Output
-                ' The Oracle and SQL Server procedure names differ. Each must stay paired with its
-                ' own database.
+                ' dExceptionalProcedure creates the procedure as VSTL_REPEXCPOverdrawnDiscr on Oracle
+                ' and as VSTL_REPEXCPOverdrawnDiscretion on SQL Server, the name the SQL Server call
+                ' below uses.
                 rsTemp = OpenDataTableWithSP_Oracle("LANVOVEX_REPEXCPOverdrawnDiscr", mSqlCmd, 0)
             Else
                 ' The array holds six parameters, 0 to 5. The last receives the procedure's return
@@ -423,7 +424,7 @@ PROC_EXIT:
                 mParam(3) = GetDBParameterWithoutCMD("@TableName", System.Data.DbType.String, mTableName, ParameterDirection.Input)
                 mParam(4) = GetDBParameterWithoutCMD("@TOBranchCode", System.Data.DbType.Int32, mToBrCode, ParameterDirection.Input)
                 mParam(5) = GetDBParameterWithoutCMD("@ReturnVal", System.Data.DbType.Int16, 0, ParameterDirection.ReturnValue)
-                rsTemp = OpenDataTableWithStoredProc("LANVOVEX_REPEXCPOverdrawnDiscretion", mParam, False, 0, True)
+                rsTemp = OpenDataTableWithStoredProc("VSTL_REPEXCPOverdrawnDiscretion", mParam, False, 0, True)
             End If
 
             If rsTemp.Rows.Count <= 0 Then

@@ -14,7 +14,7 @@ Partial Public Class dExceptionalProcedure
         Try
             ' Oracle uses Create Or Replace, so no drop is needed. The procedure is named
             ' VSTL_REPEXCPOverdrawnDiscr here but VSTL_REPEXCPOverdrawnDiscretion on SQL Server,
-            ' so a caller must pick the name for the database in use.
+            ' the name ClsReport2.GetOverDrawnDiscretion calls there.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 Dim strSql As New System.Text.StringBuilder()
                 strSql.AppendLine("Create Or Replace PROCEDURE VSTL_REPEXCPOverdrawnDiscr ")
