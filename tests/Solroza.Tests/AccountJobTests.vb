@@ -185,12 +185,13 @@ Public Class AccountJobTests
     End Sub
 
     ' A transfer batch Dr GL head / Cr the account, entered and passed as the posting job does it (the
-    ' client creates the posting procedures in day-end mode; admin's passing level gets its limits).
+    ' client creates the posting procedures in day-end mode; admin's passing level and the matrix's first
+    ' level, which a pass also weighs, get its limits).
     Friend Shared Sub Credit(ByVal acno As Double, ByVal amount As Decimal)
         Const head As Double = 9999001000706
         CreatePostingProcedures()
         OpenHead(head, "J06 TRANSFER DEBITS")
-        SetPassingLimit(9, Math.Max(amount, 100000D))
+        SetPassingLimit(1, Math.Max(amount, 100000D)) : SetPassingLimit(9, Math.Max(amount, 100000D))
 
         Dim dr As bDailyTransactions = Voucher(1001, head, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J06 TRANSFER")
         Assert.True(dr.IsValid(), dr.ErrorStr)
