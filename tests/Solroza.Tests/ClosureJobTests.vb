@@ -93,7 +93,7 @@ Public Class ClosureJobTests
 
     Private Shared Sub TypeTransferScenario()
         CreatePostingProcedures()
-        SetPassingLimit(9, 1000000D, Br) : FirstEntryByTransfer() : FirstEntryByTransfer(11)
+        SetPassingLimit(9, 1000000D, Br) : FirstEntryByTransfer()
         Checker() ' user 2, the supervisor the account helpers take
         OpenHead(FundHead, "J25 FUNDING", Br)
         Dim old As Double = OpenAccountAt(Br, "RAVI MENON")
