@@ -605,18 +605,18 @@ Skip:
                 Else
                     ' Otherwise charges, penal and interest take their outstanding, and principal
                     ' takes what is left. For example, 1000 with charges 100, penal 50 and
-                    ' interest 300 outstanding gives principal 550. A head is trimmed only when it
-                    ' alone exceeds the amount.
+                    ' interest 300 outstanding gives principal 550. A head is trimmed when it
+                    ' exceeds what the heads before it leave of the amount.
                     If mBalCharges > vBal Then mBalCharges = vBal
                     mOverDueIntDue = mDueCharges - mRecCharges - mBalCharges
-                    If mBalPenal > vBal Then
+                    If mBalPenal > vBal - mBalCharges Then
                         mBalPenal = vBal - mBalCharges
                         If mBalPenal < 0 Then
                             mBalPenal = 0
                         End If
                     End If
                     mODIntAccured = mDuePenal - mRecPenal - mBalPenal
-                    If mBalInt > vBal Then
+                    If mBalInt > vBal - (mBalCharges + mBalPenal) Then
                         mBalInt = vBal - (mBalCharges + mBalPenal)
                         If mBalInt < 0 Then
                             mBalInt = 0
