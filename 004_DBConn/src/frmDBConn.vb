@@ -164,6 +164,7 @@ Public Class frmDBConn
             chkIntegrated.Checked = False
             chkFailOver.Checked = False
             txtFailOverServerName.Text = ""
+            chkOracle.Checked = False
 
             sFileName = My.Computer.FileSystem.CurrentDirectory + "\" + sFileName
 
@@ -172,15 +173,20 @@ Public Class frmDBConn
 
                 sTmp = My.Computer.FileSystem.GetTempFileName
 
-                oFuncs = New Solroza.General.clsFunctions
-                oFuncs.DecryptFile(sFileName, sTmp)
-                oFuncs = Nothing
+                Try
+                    oFuncs = New Solroza.General.clsFunctions
+                    oFuncs.DecryptFile(sFileName, sTmp)
+                    oFuncs = Nothing
 
-                ' Unicode decoding must match the Unicode encoding used when saving, or the keys
-                ' below will not match.
-                sContent = System.Text.Encoding.Unicode.GetString(My.Computer.FileSystem.ReadAllBytes(sTmp))
-                ' The decrypted copy is deleted as soon as it has been read.
-                My.Computer.FileSystem.DeleteFile(sTmp)
+                    ' Unicode decoding must match the Unicode encoding used when saving, or the keys
+                    ' below will not match.
+                    sContent = System.Text.Encoding.Unicode.GetString(My.Computer.FileSystem.ReadAllBytes(sTmp))
+                Finally
+                    ' The decrypted copy is deleted as soon as it has been read.
+                    If My.Computer.FileSystem.FileExists(sTmp) Then
+                        My.Computer.FileSystem.DeleteFile(sTmp)
+                    End If
+                End Try
                 If sContent.Trim <> "" Then
                     ' Entries are matched by case-sensitive prefix, so each prefix must be spelled
                     ' exactly as GetConnString writes it.
@@ -188,6 +194,12 @@ Public Class frmDBConn
                     For iIndex = 0 To CShort(sParams.GetUpperBound(0))
                         ' Each length check is one less than the prefix length, so Substring never
                         ' reads past the end of a short entry.
+                        If sParams(iIndex).Length > 11 Then
+                            If sParams(iIndex).Substring(0, 12) = "Data Source=" Then
+                                chkOracle.Checked = True
+                                txtServerName.Text = sParams(iIndex).Substring(12)
+                            End If
+                        End If
                         If sParams(iIndex).Length > 6 Then
                             If sParams(iIndex).Substring(0, 7) = "Server=" Then
                                 txtServerName.Text = sParams(iIndex).Substring(7)
@@ -221,6 +233,7 @@ Public Class frmDBConn
             End If
 
         Catch ex As Exception
+            MessageBox.Show(ex.Message, "DBConn")
         Finally
             oFuncs = Nothing
         End Try
