@@ -892,6 +892,8 @@ Public Class DataCommon
             Return DT
         Catch ex As Exception
             Throw (LANVOVEXError(ex, "RunSPReturnRS", "DataCommon"))
+        Finally
+            cnClose()
         End Try
     End Function
     '''<summary>
@@ -1192,11 +1194,9 @@ Public Class DataCommon
         Try
             If DBType = DataBaseTypeEnum.dbSQLServer Or DBType = DataBaseTypeEnum.dbOracle Then
                 ObjDBConn = New OleDb.OleDbConnection
-                ObjDBTran = CType(ObjDBConn, System.Data.OleDb.OleDbConnection).BeginTransaction()
                 ObjDBConn.ConnectionString = Me.ConnectionString(DBType)
             ElseIf DBType = DataBaseTypeEnum.dbMySQL Then
                 ObjDBConn = New Odbc.OdbcConnection
-                ObjDBTran = CType(ObjDBConn, System.Data.Odbc.OdbcConnection).BeginTransaction()
                 ObjDBConn.ConnectionString = Me.ConnectionString(DBType)
             End If
             If (ObjDBConn.State = ConnectionState.Open) Then
@@ -1204,6 +1204,9 @@ Public Class DataCommon
             End If
             ObjDBConn.ConnectionString = Me.ConnectionString(DBType)
             ObjDBConn.Open()
+            If DBType = DataBaseTypeEnum.dbSQLServer Or DBType = DataBaseTypeEnum.dbOracle Or DBType = DataBaseTypeEnum.dbMySQL Then
+                ObjDBTran = CType(ObjDBConn, DbConnection).BeginTransaction()
+            End If
         Catch ex As Exception
             Throw (LANVOVEXError(ex, "OpenConnection", "DataCommom"))
         End Try
@@ -1417,12 +1420,15 @@ Public Class DataCommon
         Return bRetValue
     End Function
 
+    Private Shared ReadOnly mRandLock As New Object
+    Private Shared ReadOnly mSharedRandom As New Random
+
     Public Shared Function GetRandomString() As String
         Dim pNum As Integer = 0
         Dim strDateTime As String = ""
-        Dim mLock As Threading.Thread = Threading.Thread.CurrentThread
+        Dim mLock As Object = mRandLock
         SyncLock mLock
-            Dim mR As New Random
+            Dim mR As Random = mSharedRandom
             pNum = mR.Next(1, 999999999)
             strDateTime = pNum.ToString + DateTime.Now.ToString("ddMMyyyyhhmmssffff")
         End SyncLock
