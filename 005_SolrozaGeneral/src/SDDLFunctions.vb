@@ -1,17 +1,19 @@
 Module SDDLFunctions
     Declare Function InitializeSid Lib "advapi32.dll" (ByVal Sid As Integer, ByRef pIndentifierAuthority As Object, ByVal nSubAuthorityCount As Byte) As Integer
 
-    Declare Function GetSidSubAuthority Lib "advapi32.dll" (ByRef pSid As Object, ByVal nSubAuthority As Integer) As Integer
+    Declare Function GetSidSubAuthority Lib "advapi32.dll" (ByRef pSid As Byte, ByVal nSubAuthority As Integer) As Integer
 
     Declare Function GetSidLengthRequired Lib "advapi32.dll" (ByVal nSubAuthorityCount As Byte) As Integer
 
     Declare Function LookupAccountSid Lib "advapi32.dll" Alias "LookupAccountSidA" (ByVal lpSystemName As String, ByRef Sid As Object, ByVal name As String, ByRef cbName As Integer, ByVal ReferencedDomainName As String, ByRef cbReferencedDomainName As Integer, ByRef peUse As Short) As Integer
 
-    Declare Function GetSidSubAuthorityCount Lib "advapi32.dll" (ByRef pSid As Object) As Integer
+    Declare Function GetSidSubAuthorityCount Lib "advapi32.dll" (ByRef pSid As Byte) As Integer
 
-    Declare Function GetSidIdentifierAuthority Lib "advapi32.dll" (ByRef pSid As Object) As Integer
+    Declare Function GetSidIdentifierAuthority Lib "advapi32.dll" (ByRef pSid As Byte) As Integer
 
-    Declare Sub CopyByValMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef Destination As Object, ByVal Source As Integer, ByVal Length As Integer)
+    Declare Sub CopyByValMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef Destination As Byte, ByVal Source As Integer, ByVal Length As Integer)
+
+    Declare Sub CopyByValMemory Lib "kernel32" Alias "RtlMoveMemory" (ByRef Destination As Integer, ByVal Source As Integer, ByVal Length As Integer)
 
     Declare Sub CopyByRefMemory Lib "kernel32" Alias "RtlMoveMemory" (ByVal Destination As Integer, ByRef Source As Object, ByVal Length As Integer)
 
@@ -32,7 +34,7 @@ Module SDDLFunctions
     Public Function Convert_BIN_To_SDDL(ByRef strNTDomain As String, ByRef strNTAccount As String) As String
 
         Dim Sid(512) As Byte
-        Dim nWorkRelativeIdentifier As Integer
+        Dim nWorkRelativeIdentifier As Long
         Dim strReferencedDomainName As String
         Dim iError As Integer
         Dim ptrAuthority As Integer
@@ -43,7 +45,9 @@ Module SDDLFunctions
         Dim SIZEOF_NULL As Short
         Dim SDDL As String
         SIZEOF_NULL = 1
+        strReferencedDomainName = Space(512)
         iError = LookupAccountName("", strNTAccount, Sid(0), 512, strReferencedDomainName, 512, SIZEOF_NULL)
+        If iError = 0 Then Return ""
         ptrAuthority = GetSidIdentifierAuthority(Sid(0))
         CopyByValMemory(nAuthority(0), ptrAuthority, 6)
         SDDL = "S-" & LTrim(Str(Sid(0))) & "-" & LTrim(Str(nAuthority(5)))
@@ -77,7 +81,7 @@ Module SDDLFunctions
     Public Function Convert_ObjectSID_To_SDDL(ByRef obj As Object) As String
 
         Dim Sid(512) As Byte
-        Dim nWorkRelativeIdentifier As Integer
+        Dim nWorkRelativeIdentifier As Long
         Dim ptrAuthority As Integer
         Dim nAuthority(5) As Byte
         Dim nLoopCounter As Short
@@ -118,7 +122,7 @@ Module SDDLFunctions
     Public Function Local_Convert_BIN_To_SDDL(ByRef strNTDomain As String, ByRef strNTAccount As String) As String
 
         Dim Sid(512) As Byte
-        Dim nWorkRelativeIdentifier As Integer
+        Dim nWorkRelativeIdentifier As Long
         Dim strReferencedDomainName As String
         Dim iError As Integer
         Dim ptrAuthority As Integer
@@ -129,7 +133,9 @@ Module SDDLFunctions
         Dim SIZEOF_NULL As Short
         Dim SDDL As String
         SIZEOF_NULL = 1
+        strReferencedDomainName = Space(512)
         iError = LookupAccountName(strNTDomain, strNTAccount, Sid(0), 512, strReferencedDomainName, 512, SIZEOF_NULL)
+        If iError = 0 Then Return ""
         ptrAuthority = GetSidIdentifierAuthority(Sid(0))
         CopyByValMemory(nAuthority(0), ptrAuthority, 6)
         SDDL = "S-" & LTrim(Str(Sid(0))) & "-" & LTrim(Str(nAuthority(5))) 'S-1-5-21
