@@ -62,7 +62,7 @@ Public Class TripleDES
             output = Transform(input, m_des.CreateEncryptor(m_key, m_iv))
             EncryptWithSWKey = System.Convert.ToBase64String(output)
         Catch ex As Exception
-            EncryptWithSWKey = ""
+            Throw
         End Try
 
     End Function
@@ -88,7 +88,7 @@ Public Class TripleDES
             ' Convert the decrypted Byte array to a string and return.
             DecryptWithSWKey = m_utf8.GetString(output)
         Catch ex As Exception
-            DecryptWithSWKey = ""
+            Throw
         End Try
 
     End Function
@@ -114,7 +114,7 @@ Public Class TripleDES
             ' Return the transformed Byte array.
             Return result
         Catch ex As Exception
-            Return System.Text.Encoding.ASCII.GetBytes("")
+            Throw
         End Try
     End Function
 End Class
