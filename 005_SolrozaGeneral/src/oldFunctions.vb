@@ -20,8 +20,8 @@ Partial Public Class clsFunctions
     Private Const ENDSESSION_LOGOFF As Integer = &H80000000
 
     Private Structure POINTAPI
-        Public x As Short
-        Public y As Short
+        Public x As Integer
+        Public y As Integer
     End Structure
 
     Private Structure OSVERSIONINFO
@@ -705,6 +705,7 @@ SftwareKeyErr:
         Dim tkpNewButIgnored As TOKEN_PRIVILEGES
         Dim lBufferNeeded As Integer
         Dim lng_Ret As Integer
+        Dim sErr As String
 
         lng_Ret = LookupPrivilegeValue(vbNullString, SE_SHUTDOWN_NAME, tmpLuid)
         'OK, I got the privilege value, now, can I actually adjust it?
@@ -713,6 +714,7 @@ SftwareKeyErr:
             If hdlProcessHandle <> 0 Then
                 lng_Ret = OpenProcessToken(hdlProcessHandle, (TOKEN_ADJUST_PRIVILEGES Or TOKEN_QUERY), hdlTokenHandle)
                 If lng_Ret <> 0 Then
+                    tkp.Initialize()
                     tkp.PrivilegeCount = 1   '  One privilege to set
                     tkp.Privileges(0).Attributes = SE_PRIVILEGE_ENABLED
                     tkp.Privileges(0).pLuid.HighPart = tmpLuid.HighPart
@@ -722,7 +724,9 @@ SftwareKeyErr:
                     If lng_Ret <> 0 Then
                         NTEnableShutDown = True
                     Else
-                        Err.Raise(vbObjectError Or CInt(EShutDownErrorBaseConstant.eeSSDErrorBase + 6), (VB6.GetEXEName() & ".mShutDown"), "Can't enable shutdown: You do not have the privileges to shutdown this system. [" & WinError(Err.LastDllError) & "]")
+                        sErr = WinError(Err.LastDllError)
+                        CloseHandle(CInt(hdlTokenHandle))
+                        Err.Raise(vbObjectError Or CInt(EShutDownErrorBaseConstant.eeSSDErrorBase + 6), (VB6.GetEXEName() & ".mShutDown"), "Can't enable shutdown: You do not have the privileges to shutdown this system. [" & sErr & "]")
                     End If
                     'Don't leak token handles
                     CloseHandle(CInt(hdlTokenHandle))
@@ -1030,15 +1034,18 @@ CheckErr:
             'convert the encrypted data to string
             tInString = objCrypt.ByteArrayToString(byteArrayToEncrypt)
         Else
+            objCrypt.Dispose()
             objCrypt = Nothing
             Exit Function
         End If
         If Len(Trim(tInString)) = 0 Then
             MsgBox("Algorithm not supported by this provider")
+            objCrypt.Dispose()
             objCrypt = Nothing
             Exit Function
         End If
         Encrypt3DesByKey = objCrypt.ConvertStringToHex(tInString, True)
+        objCrypt.Dispose()
         objCrypt = Nothing
         tInString = New String(Chr(0), 250)
         Exit Function
@@ -1167,6 +1174,7 @@ ErrorLoc:
             byteArrayToEncrypt = VB6.CopyArray(objCrypt.OutputData)
             Decrypt3DesByKey = objCrypt.ByteArrayToString(byteArrayToEncrypt)
         End If
+        objCrypt.Dispose()
         objCrypt = Nothing
         tInString = New String(Chr(0), 250)
         Exit Function
@@ -1254,15 +1262,18 @@ ExportRegErr:
             'convert the encrypted data to string
             tInString = objCrypt.ByteArrayToString(byteArrayToEncrypt)
         Else
+            objCrypt.Dispose()
             objCrypt = Nothing
             Exit Function
         End If
         If Len(Trim(tInString)) = 0 Then
             MsgBox("Algorithm not supported by this provider")
+            objCrypt.Dispose()
             objCrypt = Nothing
             Exit Function
         End If
         EncryptPassword = objCrypt.ConvertStringToHex(tInString, True)
+        objCrypt.Dispose()
         objCrypt = Nothing
         tInString = New String(Chr(0), 250)
         Exit Function
@@ -1322,6 +1333,7 @@ ErrorLoc:
             byteArrayToEncrypt = VB6.CopyArray(objCrypt.OutputData)
             DecryptPassword = objCrypt.ByteArrayToString(byteArrayToEncrypt)
         End If
+        objCrypt.Dispose()
         objCrypt = Nothing
         tInString = New String(Chr(0), 250)
 
