@@ -53,6 +53,11 @@ Public Class vFramework
                 Exit Function
             End If
 
+            If HttpRuntime.Cache.Add("vFramework^" & my_3Decrypt, True, Nothing, If(dt_Time > Now, dt_Time, Now).AddMinutes(3), System.Web.Caching.Cache.NoSlidingExpiration, System.Web.Caching.CacheItemPriority.NotRemovable, Nothing) IsNot Nothing Then
+                ValidateCookieData = ""
+                Exit Function
+            End If
+
             If pCookieData.Trim <> "" Then
                 my_Cookie = oE.Decrypt3Des(pCookieData, clsFunctions.eSoftware.swABB)
 
@@ -110,6 +115,10 @@ Public Class vFramework
 
             If pWebReq.Cookies.Item("vFramework") IsNot Nothing Then
                 lsCookie = pServer.HtmlEncode(pWebReq.Cookies.Item("vFramework").Value)
+            End If
+
+            If pWebReq("hfData") Is Nothing Then
+                Return ""
             End If
 
             lsRet = ValidateCookieData(lsCookie, pWebReq("hfData").ToString, lsIP)
