@@ -154,8 +154,8 @@ Partial Public Class bNpaCal
                             If mStartdateforInterest <> Date.MinValue Then mStartdateforInterest = pWorkingDate
 
                             ' If no parameter row exists for the new code, the rates and
-                            ' indicators keep the values from the previous account in this loop,
-                            ' or zero on the first pass.
+                            ' indicators are zero for this account.
+                            mIntProRate = 0 : mAmtProRate = 0 : mDrIntInd = 0 : mMarkAccNPA = 0
                             If (objNPAParameter.GetRecordByCode(mNewCustNPACode)) Then
                                 mIntProRate = objNPAParameter.IntProRate
                                 mAmtProRate = objNPAParameter.AmtProRate
@@ -359,13 +359,13 @@ Partial Public Class bNpaCal
                 ' The receipt is used up; later rows stay unmarked.
                 If mRemAmount <= 0.0# Then Return True '' we will receive tax amount first
 
-                mTaxAmount = mOldAmount - mTaxAmountRec
+                mTaxAmount = mTotTaxAmount - mTaxAmountRec
                 If mTaxAmount > 0.0# Then
                     '' To Received Amt = Recevived Amount * tax Rate/100
                     mIntAmount = CSng(mRemAmount) * mTaxRate / 100
-                    If mIntAmount >= mAmount Then
-                        mRemAmount = mRemAmount - mAmount
-                        mIntAmount = mAmount
+                    If mIntAmount >= mTaxAmount Then
+                        mRemAmount = mRemAmount - mTaxAmount
+                        mIntAmount = mTaxAmount
                     Else
                         mRemAmount = mRemAmount - mIntAmount
                     End If
