@@ -79,7 +79,7 @@ Partial Public Class bobc
                         End If
                         'Limit Expiry
                         If CDate(.RenewalDate) < DateTime.FromOADate(CDate(purchasedate).ToOADate + 10) Then
-                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), .RenewalDate)
+                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), .RenewalDate) & "|"
                         End If
                         ' The limit may be used exactly. For example, used 800, sanction 1000,
                         ' purchase 300 gives 1100 > 1000, so it reports 200 available and 100
@@ -109,7 +109,7 @@ Partial Public Class bobc
                         End If
                         'Limit Expiry
                         If CDate(.RenewalDate) < DateTime.FromOADate(CDate(purchasedate).ToOADate + 10) Then
-                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), .RenewalDate)
+                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), .RenewalDate) & "|"
                         End If
                         If .usedlimit + pCurPurAmt > .sanctionlimit Then
                             ValidLimit += String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1144"), (.sanctionlimit - .usedlimit)) & "|"
