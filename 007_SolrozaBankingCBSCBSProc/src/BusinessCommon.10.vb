@@ -189,8 +189,6 @@ Partial Public Class BusinessCommon
                                   "<BRANCH>" & intBranchcode & "</BRANCH>" & _
                                   "<MESSAGE>" & lMessage & "</MESSAGE>"
             lRequestString = lRequestString & "<SUBJECT>Transaction Rejected for tdbatch number " & _
-                   lngTdBatchNumber & " </SUBJECT><ANYATTACHMENT>0</ANYATTACHMENT><AttachmentPath></AttachmentPath>"
-            lRequestString = lRequestString & "<SUBJECT>Transaction Rejected for tdbatch number " & _
                    lngTdBatchNumber & " </SUBJECT><ANYATTACHMENT>0</ANYATTACHMENT><AttachmentPath></AttachmentPath>" & _
                    "<ENTRYBY>" & intOperator & "</ENTRYBY></VSTLREQUEST>"
 
@@ -221,9 +219,9 @@ Partial Public Class BusinessCommon
         Try
 
             m_Path = ConfigurationManager.AppSettings("ErrorLogPath").ToString
-            ' One file per day, named WebURL plus yyyyMMdd; Trim strips slashes from both ends of
+            ' One file per day, named WebURL plus yyyyMMdd; TrimEnd strips trailing slashes from
             ' the configured path before the backslash is added.
-            strfile = m_Path.Trim("/\".ToCharArray) & "\WebURL" & Date.Now.ToString("yyyyMMdd", New System.Globalization.CultureInfo("en-US")) & ".txt"
+            strfile = m_Path.TrimEnd("/\".ToCharArray) & "\WebURL" & Date.Now.ToString("yyyyMMdd", New System.Globalization.CultureInfo("en-US")) & ".txt"
             ' The en-US culture keeps the AM/PM marker and digits the same whatever the server
             ' culture is.
             strLog = Date.Now.ToString("hh:mm:ss tt", New System.Globalization.CultureInfo("en-US")) + vbCrLf + strLog + vbCrLf + vbCrLf + vbCrLf
