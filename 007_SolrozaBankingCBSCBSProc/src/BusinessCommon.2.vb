@@ -274,7 +274,7 @@ Partial Public Class BusinessCommon
                 End If
                 lCurrencyCode = IIf(IsDBNull(RstAcDetail.Rows(0).Item("CurrencyCode")) = True, "", RstAcDetail.Rows(0).Item("CurrencyCode"))
                 strDebitName = IIf(IsDBNull(RstAcDetail.Rows(0).Item("Name")) = True, "", RstAcDetail.Rows(0).Item("Name"))
-                If (IIf(IsDBNull(RstAcDetail.Rows(0).Item("CustomerNumber")) = True, 0, RstAcDetail.Rows(0).Item("CustomerNumber")) <> lDrCustNo) Or (IIf(IsDBNull(RstAcDetail.Rows(0).Item("CustomerNumber")) = True, 0, RstAcDetail.Rows(0).Item("CustomerNumber"))) Then
+                If (IIf(IsDBNull(RstAcDetail.Rows(0).Item("CustomerNumber")) = True, 0, RstAcDetail.Rows(0).Item("CustomerNumber")) <> lDrCustNo) Or (IIf(IsDBNull(RstAcDetail.Rows(0).Item("CustomerNumber")) = True, 0, RstAcDetail.Rows(0).Item("CustomerNumber")) = 0) Then
                     strError = strError & " Customer# of " & AcNoToCompare(iCount) & " is  " & IIf(IsDBNull(RstAcDetail.Rows(0).Item("CustomerNumber")) = True, 0, RstAcDetail.Rows(0).Item("CustomerNumber")) & "|"
                     strError = strError & " Customer Name is " & Trim(RstAcDetail.Rows(0).Item("Name")) & "|"
                 End If
