@@ -24,9 +24,9 @@ Partial Public Class BusinessCommon
             Dim bytMonth As Byte = CByte(dtTrndate.Month)
 
             ' And binds tighter than Or, so this is four day-and-month pairs: true only on 1
-            ' March, 1 June, 1 September and 1 December. Any other day, including 1 January,
+            ' January, 1 April, 1 July and 1 October. Any other day, including 1 March,
             ' gives false.
-            If bytDay = 1 And bytMonth = 3 Or bytDay = 1 And bytMonth = 6 Or bytDay = 1 And bytMonth = 9 Or bytDay = 1 And bytMonth = 12 Then
+            If bytDay = 1 And bytMonth = 1 Or bytDay = 1 And bytMonth = 4 Or bytDay = 1 And bytMonth = 7 Or bytDay = 1 And bytMonth = 10 Then
                 Return True
             End If
 
