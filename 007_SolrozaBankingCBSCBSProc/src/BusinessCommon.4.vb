@@ -83,7 +83,7 @@ Partial Public Class BusinessCommon
                             objDaily = New bDailyTransactions
                             ' Under the insurance bank nature, two extra vouchers come before the
                             ' loan voucher. One goes to the charges received account on the side
-                            ' opposite the posted entry. The other credits the payable account.
+                            ' opposite the posted entry. The other credits the payable account, when one is set.
                             ' All vouchers carry the full charge amount. For example, a 500 debit
                             ' posting yields a received credit of 500, a payable credit of 500 and
                             ' a loan debit of 500, and strMsg gains three entries.
@@ -139,7 +139,7 @@ Partial Public Class BusinessCommon
                                     ' over from the previous insert.
                                     .AcNo = dblchargesINTPayableAcno
                                     .CrDr = TransactionNatureEnum.Credit
-                                    If objDaily.Amount <> 0 Then
+                                    If objDaily.Amount <> 0 And dblchargesINTPayableAcno > 0 Then
                                         If Not objDaily.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                             strError = "Error While Insert Voucher"
                                             Return False
