@@ -441,6 +441,7 @@ Partial Public Class BusinessCommon
                             objLoanDetails.InsertUpdateRecord(DataUpdateEnum.update)
                         End If
                     End If
+                    GenerateInterestRecPayVoucher = True
                 End If
             End If
         Catch ex As Exception
