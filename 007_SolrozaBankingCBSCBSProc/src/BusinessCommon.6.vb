@@ -350,17 +350,17 @@ Partial Public Class BusinessCommon
                     ' loan records. No voucher is posted for them in this method.
                     If lngInterestReceivable > Math.Abs(Val(objAccMaster.BCIssueCharges)) Then
                         If blnAYFLoadFromMaster Then
-                            lngBCIssueCharges = Math.Abs(lngBCLinkChargesMaster)
-                            lngInterestReceivable = lngInterestReceivable - lngBCLinkChargesMaster
+                            lngBCIssueCharges = Math.Abs(lngBCIssueChargesMaster)
+                            lngInterestReceivable = lngInterestReceivable - lngBCIssueChargesMaster
                         Else
                             lngBCIssueCharges = Math.Abs(Val(objAccMaster.BCIssueCharges))
                             lngInterestReceivable = lngInterestReceivable - Val(objAccMaster.BCIssueCharges)
                         End If
 
-                    ElseIf lngBCLinkChargesMaster <> 0 And blnAYFLoadFromMaster And lngInterestReceivable > lngBCLinkChargesMaster Then
-                        lngBCIssueCharges = Math.Abs(lngBCLinkChargesMaster)
-                        lngInterestReceivable = lngInterestReceivable - lngBCLinkChargesMaster
-                    ElseIf lngBCLinkChargesMaster <> 0 Then
+                    ElseIf lngBCIssueChargesMaster <> 0 And blnAYFLoadFromMaster And lngInterestReceivable > lngBCIssueChargesMaster Then
+                        lngBCIssueCharges = Math.Abs(lngBCIssueChargesMaster)
+                        lngInterestReceivable = lngInterestReceivable - lngBCIssueChargesMaster
+                    ElseIf lngBCIssueChargesMaster <> 0 Then
                         lngBCIssueCharges = lngInterestReceivable
                         lngInterestReceivable = 0
                     End If
@@ -690,7 +690,7 @@ Partial Public Class BusinessCommon
                     pobjDaily.LoanRecPenal = pobjDaily.LoanRecPenal + lngPenalInterestReceivable + lngPenalInterest
                     pobjDaily.LoanRecInterest = pobjDaily.LoanRecInterest + lngInterestPayable + lngNPAPayable
                     If GetBankNature() = 11 Then
-                        pobjDaily.LoanRecCharges = pobjDaily.LoanRecCharges + lngCharges + lngInsuranceCharges
+                        pobjDaily.LoanRecCharges = pobjDaily.LoanRecCharges + lngCharges
                     Else
                         pobjDaily.LoanRecCharges = pobjDaily.LoanRecCharges + lngCharges
                     End If
