@@ -112,7 +112,8 @@ Partial Public Class BusinessCommon
                 .TrnProcessType = TransProcessEnum.SavingTraslation
 
                 If Not .Amount = 0 Then
-                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                    If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        Throw New Exception("Daily transaction insert failed.")
                     End If
                 End If
             End With
