@@ -72,7 +72,7 @@ Partial Public Class BusinessCommon
                         ' penal 100 gives 300, 500, 200 and 0, so penal gets nothing.
                         If VchAmount > Math.Abs(pobjDaily.LoanRecRevInt) Then
                             DRRevInt = Math.Abs(pobjDaily.LoanRecRevInt)
-                            VchAmount = VchAmount - pobjDaily.LoanRecRevInt
+                            VchAmount = VchAmount - DRRevInt
                         Else
                             DRRevInt = VchAmount
                             VchAmount = 0
@@ -89,7 +89,7 @@ Partial Public Class BusinessCommon
                     If VchAmount <> 0 And objAc.DrInterest <> 0 Then
                         If VchAmount > Math.Abs(objAc.DrInterest) Then
                             DRInt = Math.Abs(objAc.DrInterest)
-                            VchAmount = VchAmount - objAc.DrInterest
+                            VchAmount = VchAmount - DRInt
                         Else
                             DRInt = VchAmount
                             VchAmount = 0
@@ -131,7 +131,7 @@ Partial Public Class BusinessCommon
                     If VchAmount <> 0 And objAc.InterestInd7 <> 0 Then
                         If VchAmount > Math.Abs(objAc.InterestInd7) Then
                             DRInt7 = Math.Abs(objAc.InterestInd7)
-                            VchAmount = VchAmount - objAc.InterestInd7
+                            VchAmount = VchAmount - DRInt7
                         Else
                             DRInt7 = VchAmount
                             VchAmount = 0
@@ -146,7 +146,7 @@ Partial Public Class BusinessCommon
                     If VchAmount <> 0 And objAc.PenalInterest <> 0 Then
                         If VchAmount > Math.Abs(objAc.PenalInterest) Then
                             DRPenal = Math.Abs(objAc.PenalInterest)
-                            VchAmount = VchAmount - objAc.PenalInterest
+                            VchAmount = VchAmount - DRPenal
                         Else
                             DRPenal = VchAmount
                             VchAmount = 0
@@ -182,6 +182,7 @@ Partial Public Class BusinessCommon
                     End If
                 End If
             End If
+            GenerateInterestRecPayVoucherFORAB = True
 ' This is reached by GoTo from inside Try, so the Finally block still runs.
 ExitHandler:
             Exit Function
@@ -238,8 +239,8 @@ ExitHandler:
                         GenLoanRepayForReverseReceivableInterest = False
                         GoTo ExitHandler
                     End If
-                    If objAc.AccountMaster.InterestIndDr <> 2 Then GoTo ExitHandler
-                    If objAcType.GenerateInt7RecPayVch = 0 Then GoTo ExitHandler
+                    If objAc.AccountMaster.InterestIndDr <> 2 Then Continue For
+                    If objAcType.GenerateInt7RecPayVch = 0 Then Continue For
                     objLoanInt = New bLoanIntCal
                     If objAc.AccountMaster.InterestInd7 <> 0 Then
                         ' Three system vouchers carry the same silent interest amount: a credit to
