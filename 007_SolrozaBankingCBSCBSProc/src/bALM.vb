@@ -385,6 +385,7 @@ Public Class bALM
                                                intPartWithdrawal, intTDS, intMaturityAmount, dbl1_15, dbl16_30, dbl31_60, dbl61_90, dbl91_180, dbl181_365, _
                                                dbl1_2, dbl2_3, dbl3_4, dbl4_5, dbl5Above, dblPer) = False Then
                 strError = objdata.strErr
+                Exit Function
             End If
             GetALMMapingInsertUpdate = True
         Catch ex As Exception
@@ -401,6 +402,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             If objdata.GetALMMapingInsertUpdate1(intinsert, dt) = False Then
                 strError = objdata.strErr
+                Exit Function
             End If
             GetALMMapingInsertUpdate1 = True
         Catch ex As Exception
@@ -469,6 +471,7 @@ Public Class bALM
             Dim objdata As New Solroza.Banking.CBS.CBSData.dALM
             If objdata.GetALMNoteInsert(ALMRepNo, strNote1, strNote2, strNote3, strNote4, strNote5, strNote6) = False Then
                 strError = objdata.strErr
+                Exit Function
             End If
             GetALMNoteInsert = True
         Catch ex As Exception
