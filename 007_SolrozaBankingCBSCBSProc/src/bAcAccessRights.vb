@@ -93,8 +93,8 @@ Public Class bAcAccessRights
         End If
     End Sub
     ''' <summary>
-    ''' Zero values are written as 0, not DBNull. Only the insert branch turns an empty EntryDate
-    ''' into DBNull; the update branch writes EntryDate as it is.
+    ''' Zero values are written as 0, not DBNull. Both branches turn an empty EntryDate
+    ''' into DBNull.
     ''' </summary>
     Private Sub FillRs(ByRef UpdateMode As DataUpdateEnum)
         If rsMain Is Nothing = False Then
@@ -116,7 +116,7 @@ Public Class bAcAccessRights
                         myCurrentRow.Item("AcNo") = AcNo
                         myCurrentRow.Item("CrDr") = CrDr
                         myCurrentRow.Item("EntryNode") = EntryNode
-                        myCurrentRow.Item("EntryDate") = EntryDate
+                        myCurrentRow.Item("EntryDate") = IIf(IsDateNull(EntryDate) = True, DBNull.Value, EntryDate)
                         myCurrentRow.Item("EntryOpr") = EntryOpr
                     End If
                 Catch ex As Exception
