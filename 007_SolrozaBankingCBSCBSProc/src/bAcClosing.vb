@@ -697,10 +697,10 @@ FindIfChqInBooking_Error:
                 ' Loans accrue interest only up to the day before the close date, so closing
                 ' on the 15th charges interest through the 14th. Other base types run up to
                 ' the close date itself.
-                bIntCalc.FindIntForAcClosing(Me.Acno, bAcc.BaseType, Me.CloseDate.AddDays(-1), pRefIntType, pRefIntAmount, pRefAgClIntAmount, pRefPnlIntAmount, Date.MinValue, 0, 1, False, True, False, False, Date.MinValue, TaxOnCrInt, pPrinPenal, pIntPenal)
+                bIntCalc.FindIntForAcClosing(pAcNo, bAcc.BaseType, Me.CloseDate.AddDays(-1), pRefIntType, pRefIntAmount, pRefAgClIntAmount, pRefPnlIntAmount, Date.MinValue, 0, 1, False, True, False, False, Date.MinValue, TaxOnCrInt, pPrinPenal, pIntPenal)
 
             Else
-                bIntCalc.FindIntForAcClosing(Me.Acno, bAcc.BaseType, Me.CloseDate, pRefIntType, pRefIntAmount, pRefAgClIntAmount, pRefPnlIntAmount, Date.MinValue, 0, 1, False, True, False, False, Date.MinValue, TaxOnCrInt, pPrinPenal, pIntPenal)
+                bIntCalc.FindIntForAcClosing(pAcNo, bAcc.BaseType, Me.CloseDate, pRefIntType, pRefIntAmount, pRefAgClIntAmount, pRefPnlIntAmount, Date.MinValue, 0, 1, False, True, False, False, Date.MinValue, TaxOnCrInt, pPrinPenal, pIntPenal)
 
             End If
 
