@@ -201,7 +201,7 @@ Public Class bAcOpenBulkDetails
                 GetRecord(Auto_Renamed)
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
-                rsMain.Rows.Add(rsMain.NewRow)
+                rsMain.Rows.InsertAt(rsMain.NewRow, 0)
             End If
             FillRs()
             lReturn = lData.InsertUpdateRecord(rsMain)
