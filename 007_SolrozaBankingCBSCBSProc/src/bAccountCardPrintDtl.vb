@@ -303,9 +303,9 @@ Public Class bAccountCardPrintDtl
 
             InsertUpdateRecord = dAccountCardPrintDtl.InsertUpdateRecord(rsMain)
 
-            ' This runs after the card row is saved, whether or not the save returned True. Its
+            ' This runs only after the card row is saved and the save returned True. Its
             ' Boolean result is ignored, so the outcome is only visible through VoucherMessage.
-            If genDuplicateCardIssueCharges Then
+            If genDuplicateCardIssueCharges AndAlso InsertUpdateRecord Then
                 ' AcNo is a Long but is passed as a Double, so account numbers keep exact values
                 ' only up to 2^53.
                 GenDuplicateCardIsuueChargesVouchers(branchCode, AcNo, ChargeAmt, OperatorId, terminalId)
