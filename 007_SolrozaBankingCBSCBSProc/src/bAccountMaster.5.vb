@@ -92,9 +92,9 @@ Partial Public Class bAccountMaster
             Dim intOldloantenure As Integer
             Dim intOldFlatFloatPattern As Integer
             Dim intOldPLRMargin As Integer
-            Dim bytOldMinSpreadRate As Byte
-            Dim bytOldMaxSpreadRate As Byte
-            Dim bytOldMonthForFixedRate As Byte
+            Dim bytOldMinSpreadRate As Decimal
+            Dim bytOldMaxSpreadRate As Decimal
+            Dim bytOldMonthForFixedRate As Decimal
             Dim strOldClosingCharges As String
             Dim strOldChequeBookIssueCharges As String
             Dim strOldStopPaymentCharges As String
@@ -227,6 +227,9 @@ Partial Public Class bAccountMaster
                 intOldloantenure = IIf(IsDBNull(.Rows(0).Item("loantenure")) = True, 0, .Rows(0).Item("loantenure"))
                 intOldFlatFloatPattern = IIf(IsDBNull(.Rows(0).Item("FixedFlaotPatterncode")) = True, 0, .Rows(0).Item("FixedFlaotPatterncode"))
                 intOldPLRMargin = IIf(IsDBNull(.Rows(0).Item("PLRMarginRate")) = True, 0, .Rows(0).Item("PLRMarginRate"))
+                bytOldMinSpreadRate = IIf(IsDBNull(.Rows(0).Item("minSpreadRate")) = True, 0, .Rows(0).Item("minSpreadRate"))
+                bytOldMaxSpreadRate = IIf(IsDBNull(.Rows(0).Item("maxSpreadRate")) = True, 0, .Rows(0).Item("maxSpreadRate"))
+                bytOldMonthForFixedRate = IIf(IsDBNull(.Rows(0).Item("MonthForFixedRate")) = True, 0, .Rows(0).Item("MonthForFixedRate"))
                 strOldClosingCharges = IIf(IsDBNull(.Rows(0).Item("ClosingCharges")) = True, "", .Rows(0).Item("ClosingCharges"))
                 strOldChequeBookIssueCharges = IIf(IsDBNull(.Rows(0).Item("ChequeBookIssueCharges")) = True, "", .Rows(0).Item("ChequeBookIssueCharges"))
                 strOldStopPaymentCharges = IIf(IsDBNull(.Rows(0).Item("StopPaymentCharges")) = True, "", .Rows(0).Item("StopPaymentCharges"))
@@ -328,7 +331,7 @@ Partial Public Class bAccountMaster
                 bDataChanged = True
                 ' Both descriptions come from the credit rate pattern lookup. The value fields
                 ' hold the pattern numbers themselves.
-                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "CrInterest", (intOldCrPattern), "Old Cr. Rate Pattern : " & objCreditRatesPattern.GetDescForPatternNo(intOldCrPattern), Me.CrPattern, "New Cr. Rate Pattern :" & objCreditRatesPattern.GetDescForPatternNo(Me.CrPattern), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
+                objHist.AddChanges(BranchCode, iCorrectionBatchID, "AccountMaster", "CrPattern", (intOldCrPattern), "Old Cr. Rate Pattern : " & objCreditRatesPattern.GetDescForPatternNo(intOldCrPattern), Me.CrPattern, "New Cr. Rate Pattern :" & objCreditRatesPattern.GetDescForPatternNo(Me.CrPattern), Acno, 0, varCurrWD, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, ProcessModified, Nothing)
             End If
             ' Equals on the stored value compares both type and value. A boxed Date matches only a
             ' Date with the same ticks, so any difference in the time part also counts as a
