@@ -72,6 +72,7 @@ Partial Public Class bAccountMaster
             Next
             objclsSysParam = Nothing
             objclsQISTran = Nothing
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GenerateQISSchedule", gModuleName)
         End Try
