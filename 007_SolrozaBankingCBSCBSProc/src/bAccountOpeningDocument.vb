@@ -168,7 +168,7 @@ Public Class bAccountOpeningDocument
     Public Function RemoveDocument(ByVal pAutoNo As Integer) As Boolean
         Try
             Dim dData As New CBSData.dAccountOpeningDocument
-            Call dData.RemoveDocument(Me.mvarAuto)
+            RemoveDocument = dData.RemoveDocument(pAutoNo)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RemoveDocument", gModuleName)
         End Try
