@@ -81,7 +81,7 @@ Partial Public Class bAccountTypeBr
                     ' Checks stop at the first failure, so the current rate is tested against the
                     ' minimum before the minimum is tested against the maximum.
                     If MinCreditInterestRate > CreditInterestRate Then
-                        ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0118") & "|" '"Current Interest rate Between Min & Max values !"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0118") & "|" '"Current Interest rate Between Min & Max values !"
                         Return False
                     End If
 
