@@ -321,6 +321,8 @@ Partial Public Class bAccountTypeBr
                 ' Taken as it stands, DBNull included, so the date gate further down can see an
                 ' empty stored date.
                 oldSBCAIntLastProvisionDate = .Rows(0)("SBCAIntLastProvisionDate")
+                oldSBCAIntProvisionAmt = IIf(IsDBNull(.Rows(0)("SBCAIntProvisionAmt")), 0, .Rows(0)("SBCAIntProvisionAmt"))
+                oldIntAsPerRepaySch = IIf(IsDBNull(.Rows(0)("IntAsPerRepaySch")), 0, .Rows(0)("IntAsPerRepaySch"))
                 oldIntroEligiblePeriod = IIf(IsDBNull(.Rows(0)("IntroEligiblePeriod")), 0, .Rows(0)("IntroEligiblePeriod"))
 
                 ' One bChangeHistory instance receives every entry of this correction, in the
