@@ -21,6 +21,7 @@ Partial Public Class bAccounts
 		
 		Dim arrAcList As Object
 		Dim arrAc As Object
+		Dim objBatchID As Object
 		
 		obj = New bCustomer
 		
@@ -64,11 +65,12 @@ Partial Public Class bAccounts
                             .blnRecordChanges = True
                             .intProcessToSave = AccountOpeningProcessEnum.AcOpProcessMultipleAcCustomerChange
 
-                            ' The batch ID is fetched only while the first list entry is being
-                            ' processed. Later accounts reuse it.
-                            If intCount = 0 Then
-                                .iBatchID = GetCorrectionBatchID()
+                            ' The batch ID is fetched for the first account that is loaded.
+                            ' Later accounts reuse it.
+                            If objBatchID Is Nothing Then
+                                objBatchID = GetCorrectionBatchID()
                             End If
+                            .iBatchID = objBatchID
                             If .InsertUpdateRecord(DataUpdateEnum.Update) Then
 
                                 blnUpdated = True
@@ -133,7 +135,7 @@ Partial Public Class bAccounts
 
                     If objbAc.CurrencyCode.Trim.ToUpper <> CurrencyCode.Trim.ToUpper Then
                         IsValidBGAccount = False
-                        ErrorStr = GetBusinessMessage(BusinessResource.AccountResource, "Msg0102") & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0102") & "|"
                     End If
 
                     AccountMaster.IntroducerName = objbAc.Name.Trim
@@ -489,12 +491,12 @@ Partial Public Class bAccounts
 
                             UpLimit_0_Changed_Principle = .NumberOfInst
                             If pInstAmt > 0 Then
-                                ' CurrentSlabRate is an annual percentage, so dividing by 1200
+                                ' decNewPLRRate is an annual percentage, so dividing by 1200
                                 ' gives a monthly fraction. NPer then gives the number of payments
                                 ' needed for the given instalment. For example, 100000 at 12% with
                                 ' 10000 a month gives about 10.59, which is stored as 11 in the
                                 ' Long.
-                                UpLimit_0_Changed_Principle = Financial.NPer(System.Convert.ToDouble(CurrentSlabRate / 1200), System.Convert.ToDouble(-pInstAmt), System.Convert.ToDouble(DrawingPowerToCons))
+                                UpLimit_0_Changed_Principle = Financial.NPer(System.Convert.ToDouble(decNewPLRRate / 1200), System.Convert.ToDouble(-pInstAmt), System.Convert.ToDouble(DrawingPowerToCons))
                                 .NumberOfInst = UpLimit_0_Changed_Principle
                             End If
 
@@ -506,7 +508,7 @@ Partial Public Class bAccounts
 
                             UpLimit_0_Changed_Principle = .NumberOfInst
                             If pInstAmt > 0 Then
-                                UpLimit_0_Changed_Principle = Financial.NPer(System.Convert.ToDouble(CurrentSlabRate / 1200), System.Convert.ToDouble(-pInstAmt), System.Convert.ToDouble(DrawingPowerToCons))
+                                UpLimit_0_Changed_Principle = Financial.NPer(System.Convert.ToDouble(decNewPLRRate / 1200), System.Convert.ToDouble(-pInstAmt), System.Convert.ToDouble(DrawingPowerToCons))
                                 .NumberOfInst = UpLimit_0_Changed_Principle
                             End If
 
@@ -658,7 +660,7 @@ Partial Public Class bAccounts
                         ' so the result is a schedule total.
                         If pInstAmt > 0 And (rtnIntCalcType = BankNatureEnum.BankNatureJMCUB Or rtnIntCalcType = BankNatureEnum.NBFC _
                             Or rtnIntCalcType = BankNatureEnum.BankNatureHFC Or value) Then
-                            UpLimit_0_Changed_Principle = UpLimit_0_Changed_Principle + .DueInstalment
+                            UpLimit_0_Changed_Principle = .NumberOfInst + .DueInstalment
                             .NumberOfInst = UpLimit_0_Changed_Principle
                         End If
 
