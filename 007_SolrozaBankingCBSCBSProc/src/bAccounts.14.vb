@@ -204,6 +204,9 @@ Partial Public Class bAccounts
         Try
             intProcessToSave = EnumClass.AccountOpeningProcessEnum.ACCOUNT_IN_MULTIPLECURRENCY
             blnError = InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATE)
+            If blnError = False Then
+                Return False
+            End If
             objAcData = New dAccounts
 
             blnError = objAcData.SaveAccountInMultipleCurrency(pAcTypeString, pAcNo)
@@ -343,7 +346,7 @@ Partial Public Class bAccounts
                                 If blnChangeInstallmentAmount = False Then
                                     ' Int drops the fraction of the principal part, and the
                                     ' instalment's remainder goes to interest.
-                                    objSchedule.PrincipleBreakUp = Int(PPmt(pRate / 1200, objSchedule.SerialNo, Me.objLoan.NumberOfInst, (-mDblPrincipal)))
+                                    objSchedule.PrincipleBreakUp = Int(PPmt(pRate / 1200, objSchedule.SerialNo - Me.objLoan.DueInstalment, mIntNoOfInst, (-mDblPrincipal)))
                                 Else
                                     dblPMT = PPmt(pRate / 1200, objNewSchdInstSrNo, mIntNoOfInst, (-mDblPrincipal))
                                     ' Rounds half up to two decimals: 123.456 + 0.005 = 123.461,
