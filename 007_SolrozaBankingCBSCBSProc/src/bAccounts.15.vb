@@ -32,6 +32,7 @@ Partial Public Class bAccounts
                     IsValidForAMLForDirectAc()
                 End If
             Next
+            Return True
         Catch ex As Exception
             LANVOVEXError(ex, "GenerateAMLDataforDailyDepositAc", gModuleName)
         Finally
@@ -162,7 +163,7 @@ Partial Public Class bAccounts
                     objTrn.LedgerNumber = objTrn.Accounts.Ledger
                     objTrn.VoucherNumber = 1
                     objTrn.VoucherTakenFrom = ModuleTypesEnum.CIF
-                    objTrn.VoucherType = VoucherTypesEnum.CreditVoucher
+                    objTrn.VoucherType = VoucherTypesEnum.DebitVoucher
                     objTrn.TrnProcessType = TransProcessEnum.Authorisation
                     objTrn.DepositNumber = 0
                     objTrn.SystemGenerated = 1
