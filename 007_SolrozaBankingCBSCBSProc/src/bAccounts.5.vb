@@ -97,7 +97,7 @@ Partial Public Class bAccounts
                 End With
 
             End If
-            Return UpdatePreviousRateRecord
+            Return blnUpdationOK
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdatePreviousRateRecord", gModuleName)
         End Try
@@ -172,6 +172,7 @@ Partial Public Class bAccounts
             dt = daAcc.GetRecord(dblPayToAcno)
             ' An account number with no record returns False with strRtnMsg untouched.
             If dt.Rows.Count = 0 Then Exit Function
+            IsValidPayToAcno = True
             ' Each failing check overwrites strRtnMsg. The message returned is therefore the last
             ' failure found, in the order authorisation, closure, then incomplete opening.
             If dt.Rows(0).Item("Authorised") <> 0 Then
