@@ -435,6 +435,7 @@ Partial Public Class bAccounts
                 If blnAcMultiPassProcStarted = False Then
                     oRs = odAccounts.GetMultiCurrencyAccountList(CustomerNumber, Me.AcNo, BaseType, 1)
                     For Each row As DataRow In oRs.Rows
+                        If Not oAccounts Is Nothing Then oAccounts.Dispose()
                         oAccounts = New bAccounts
                         oAccounts.NewAccountInitialise()
                         oAccounts.Supervisor = Supervisor
@@ -448,12 +449,13 @@ Partial Public Class bAccounts
                             blnUpdated = True
                         Else
                             blnUpdated = False
+                            Pass = False
                         End If
                     Next row
                 End If
             End If
             'Update Account Status Change History for both Pass and Correction Authorise
-            If blnAuthoHistory And iBatchID > 0 Then
+            If blnAuthoHistory And iBatchID > 0 And Not oChangeHistoryDAL Is Nothing Then
 
                 dtFreezHist = oChangeHistoryDAL.GetRecord(BranchCode, iBatchID,
                 oChangeHistoryDAL.GetTableCode("ACCOUNTS"), oChangeHistoryDAL.GetFieldCode("ACCOUNTS", "STATUS"), Me.AcNo, 0,
