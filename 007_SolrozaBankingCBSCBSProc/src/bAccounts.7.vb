@@ -296,7 +296,7 @@ Partial Public Class bAccounts
             ' 1 July); 6 is 1 January or 1 July; 7 is 1 January of the next year. Any other value
             ' leaves the date unchanged but still saves.
             If Me.StatementFrequency = 1 Then
-                Me.NextStmtDate += 1
+                Me.NextStmtDate = CDate(Me.NextStmtDate).AddDays(1)
             ElseIf Me.StatementFrequency = 2 Then
                 Me.NextStmtDate = GetNextWeekDay(dWeekDay)
             ElseIf Me.StatementFrequency = 3 Then
@@ -352,7 +352,7 @@ Partial Public Class bAccounts
                 ' The search starts the day after the current date, so a Monday date yields the
                 ' following Monday, seven days later. With no date set, the search starts from the
                 ' working date itself, which is returned unchanged if it already matches.
-                GetNextWeekDay = Me.NextStmtDate + 1
+                GetNextWeekDay = CDate(Me.NextStmtDate).AddDays(1)
             End If
             Do While GetNextWeekDay.ToString("dddd").ToUpper <> sWeekDay.Trim.ToUpper
                 GetNextWeekDay = Date.FromOADate(GetNextWeekDay.ToOADate() + 1)
