@@ -212,6 +212,7 @@ Partial Public Class bAccounts : Inherits BusinessCommon : Implements IDisposabl
         GetPenalIntCalcRecord = True
         Try
             If GetRecord(dblAcNo) = False Then
+                GetPenalIntCalcRecord = False
                 Exit Function
             End If
             If iMode = Enums.EnumClass.AccountGetOptionsEnum.AccountGetAuthorise Then
