@@ -113,7 +113,7 @@ Partial Public Class bAccounts
                         If System.DateTime.DaysInMonth(CDate(LoanDetails.FirstInstDate).Year, CDate(LoanDetails.FirstInstDate).Month) = CDate(LoanDetails.FirstInstDate).Day Then
                             dtRenewalDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, pintNoOfInstForTenor, CDate(LoanDetails.FirstInstDate))
                             dtRenewalDate = DateSerial(CDate(dtRenewalDate).Year, CDate(dtRenewalDate).Month, System.DateTime.DaysInMonth(CDate(dtRenewalDate).Year, CDate(dtRenewalDate).Month) + 0)
-                            If CDate(dtRenewalDate).Day > CDate(mdtCurrLoanRenewdate).Day Then
+                            If Not IsDBNull(mdtCurrLoanRenewdate) AndAlso mdtCurrLoanRenewdate.ToString <> "" AndAlso CDate(dtRenewalDate).Day > CDate(mdtCurrLoanRenewdate).Day Then
                                 dtRenewalDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, pintNoOfInstForTenor, CDate(LoanDetails.FirstInstDate))
                             End If
                         Else
@@ -143,6 +143,7 @@ Partial Public Class bAccounts
                         crObjAccParaLoan = New dLoanAccountTypePara
                         If crObjAccParaLoan.IsGoldMaxplus(AcType, CurrencyCode) Then
                             If DateDiff(Microsoft.VisualBasic.DateInterval.Day, CDate(OpeningDate), CDate(LoanDetails.FirstInstDate)) > 15 Then
+                                mblnOkay = False
                                 ErrorStr = ErrorStr & "Loan period should not greater than 15 days |"
                             End If
                         End If
@@ -167,10 +168,11 @@ Partial Public Class bAccounts
                     ' 10000 terminal over 12 instalments is 80000 / 10 = 8000. Exit Try then
                     ' leaves before any interest is added, so crRtnInterestAmount is left
                     ' unchanged.
-                    .InstalmentAmount = System.Math.Round(pIntCapPrinc / pLonIninst)
-                    mblnOkay = True
+                    If pLonIninst <> 0 Then
+                        .InstalmentAmount = System.Math.Round(pIntCapPrinc / pLonIninst)
+                    End If
                     Exit Try
-                Else
+                ElseIf .NumberOfInst <> 0 Then
                     If getBankNature() = 9 Then
 
                         If LoanDetails.IntFreq <> 0 Then
@@ -325,7 +327,7 @@ Partial Public Class bAccounts
                             ' first instalment. Passing the renewal date only sets WarningMsg and
                             ' does not fail validation.
                             dtLoanMaturityDate = DateAdd(Microsoft.VisualBasic.DateInterval.Day, (LoanDetails.NumberOfInst * LoanDetails.InstFrequency), CDate(LoanDetails.FirstInstDate))
-                            If Not IsDBNull(mdtCurrLoanRenewdate) Then
+                            If Not IsDBNull(mdtCurrLoanRenewdate) AndAlso mdtCurrLoanRenewdate.ToString <> "" Then
                                 If CDate(mdtCurrLoanRenewdate) < CDate(dtLoanMaturityDate) Then
                                     WarningMsg = String.Format(GetBusinessMessage(BusinessResource.AccountResource, "Msg0084"), dtLoanMaturityDate, mdtCurrLoanRenewdate)
                                 End If
@@ -398,11 +400,10 @@ Partial Public Class bAccounts
         Dim mIntLoop As Short
         Try
             If mintFreq <> 0 Then
-                ' Frequency in days is truncated to whole months and scaled by 1200, so 90 days
-                ' gives a rate divisor of 3600. A frequency under 30 days becomes 0 and uses the
-                ' monthly divisor of 1200.
+                ' Frequency in days is truncated to whole months, and the monthly divisor of 1200
+                ' is divided by them, so 90 days gives a rate divisor of 400. A frequency under 30
+                ' days becomes 0 and uses the monthly divisor of 1200.
                 mintFreq = Microsoft.VisualBasic.Int(mintFreq / 30)
-                mintFreq = 12 * mintFreq * 100
             End If
 
             ' Each period's interest is rounded before it is added, so the total can differ from
@@ -411,7 +412,7 @@ Partial Public Class bAccounts
                 If mintFreq = 0 Then
                     mdbllInterest = mdbllInterest + System.Math.Round(Microsoft.VisualBasic.Financial.IPmt(crRate / 1200, mIntLoop, intNoofInst, -crPrincAmt, 0, DueDate.EndOfPeriod))
                 Else
-                    mdbllInterest = mdbllInterest + System.Math.Round(Microsoft.VisualBasic.Financial.IPmt(crRate / mintFreq, mIntLoop, intNoofInst, -crPrincAmt, 0, DueDate.EndOfPeriod))
+                    mdbllInterest = mdbllInterest + System.Math.Round(Microsoft.VisualBasic.Financial.IPmt(crRate * mintFreq / 1200, mIntLoop, intNoofInst, -crPrincAmt, 0, DueDate.EndOfPeriod))
                 End If
             Next mIntLoop
             GetLoanInterestAmount = mdbllInterest
