@@ -974,7 +974,7 @@ Partial Public Class bAccounts
                         crInt = crInt + (DueAmount - LoanDetails.Principle)
                         DueAmount = LoanDetails.Principle
                     End If
-                    If DueAmount > CrPri Then
+                    If DueAmount < CrPri Then
                         CrPri = DueAmount
                     End If
                 Else
@@ -1075,9 +1075,9 @@ RECHECK:
                     PendingPickedUp = True
                     GoTo RECHECK
                 End If
-                ' The figure returned is taken afresh from the totals. It therefore carries the
+                ' Unless zeroed above, the figure returned is taken afresh from the totals. It therefore carries the
                 ' principal reset by the balance cap and any charges added for a matured loan.
-                LoanODue = TotalDue - TotalRec
+                If LoanODue <> 0 Then LoanODue = TotalDue - TotalRec
 
                 If LoanDetails.InstalmentAmount <> 0 Then
                     If LoanDetails.InstallmentType = 0 Then
