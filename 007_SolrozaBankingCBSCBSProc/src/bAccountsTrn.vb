@@ -72,7 +72,7 @@ Public Class bAccountsTrn
             shtActype = CType(Val(tblValid.Rows(0).Item("actype").ToString), Short)
             strAlphaCode = tblValid.Rows(0).Item("AlphaCode").ToString
             intCustNo = CType(Val(tblValid.Rows(0).Item("customernumber").ToString), Integer)
-            dblAcno = CType(Val(tblValid.Rows(0).Item("acno").ToString), Double)
+            Me.dblAcno = CType(Val(tblValid.Rows(0).Item("acno").ToString), Double)
             strName = tblValid.Rows(0).Item("name").ToString
             bytStatus = CType(Val(tblValid.Rows(0).Item("status").ToString), Byte)
             bytIsInactive = CType(Val(tblValid.Rows(0).Item("IsInActive").ToString), Byte)
