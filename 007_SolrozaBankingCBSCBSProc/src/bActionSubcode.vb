@@ -144,6 +144,7 @@ Public Class bActionSubcode
 
             ' In update mode no row is added, and FillRs edits the loaded row in place.
             If UpdateMode = DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 objNewRow = rsMain.NewRow
                 rsMain.Rows.Add(objNewRow)
             Else
