@@ -130,8 +130,9 @@ Public Class bActioncode : Inherits BusinessCommon
                 GetRecord(Code)
             End If
 
-            ' FillRs writes Rows(0), so an insert relies on rsMain holding no earlier row.
+            ' FillRs writes Rows(0), so an insert first clears any earlier row from rsMain.
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rw = rsMain.NewRow
                 rsMain.Rows.Add(rw)
             Else
