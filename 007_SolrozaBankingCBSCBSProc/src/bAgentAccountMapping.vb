@@ -240,7 +240,7 @@ Public Class bAgentAccountMapping
     Public Function GetAgentExistAccount(ByVal iAgentId As Integer, Optional ByVal pCondition As String = "") As DataTable
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            GetAgentExistAccount = obj.GetAgentExistAccount(iAgentId, "")
+            GetAgentExistAccount = obj.GetAgentExistAccount(iAgentId, pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetAgentExistAccount", g_modName)
         End Try
@@ -249,7 +249,7 @@ Public Class bAgentAccountMapping
     Public Function DeleteRecordForAgent(ByVal iAgentId As Integer, Optional ByVal pCondition As String = "") As Boolean
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            DeleteRecordForAgent = obj.DeleteRecordForAgent(iAgentId, "")
+            DeleteRecordForAgent = obj.DeleteRecordForAgent(iAgentId, pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteRecordForAgent", g_modName)
         End Try
@@ -258,7 +258,7 @@ Public Class bAgentAccountMapping
     Public Function GetGridForAuthorisation(Optional ByVal pCondition As String = "") As DataTable
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            GetGridForAuthorisation = obj.GetGridForAuthorisation("")
+            GetGridForAuthorisation = obj.GetGridForAuthorisation(pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetGridForAuthorisation", g_modName)
         End Try
@@ -267,7 +267,7 @@ Public Class bAgentAccountMapping
     Public Function GetAgentExistAccountForAuthorise(ByVal iAgentId As Integer, Optional ByVal pCondition As String = "") As DataTable
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            GetAgentExistAccountForAuthorise = obj.GetAgentExistAccountForAuthorise(iAgentId, "")
+            GetAgentExistAccountForAuthorise = obj.GetAgentExistAccountForAuthorise(iAgentId, pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetAgentExistAccountForAuthorise", g_modName)
         End Try
@@ -277,7 +277,7 @@ Public Class bAgentAccountMapping
     Public Function AuthorisRecordForAgent(ByVal iAgentId As Integer, ByVal iAuthorisedBy As Short, ByVal iAuthorisedTime As DateTime, Optional ByVal pCondition As String = "") As Boolean
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            AuthorisRecordForAgent = obj.AuthorisRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, "")
+            AuthorisRecordForAgent = obj.AuthorisRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AuthorisRecordForAgent", g_modName)
         End Try
@@ -287,7 +287,7 @@ Public Class bAgentAccountMapping
     Public Function RejectRecordForAgent(ByVal iAgentId As Integer, ByVal iAuthorisedBy As Short, ByVal iAuthorisedTime As DateTime, Optional ByVal pCondition As String = "") As Boolean
         Try
             Dim obj As New CBSData.dAgentAccountMapping
-            RejectRecordForAgent = obj.RejectRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, "")
+            RejectRecordForAgent = obj.RejectRecordForAgent(iAgentId, iAuthorisedBy, iAuthorisedTime, pCondition)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RejectRecordForAgent", g_modName)
         End Try
