@@ -183,6 +183,7 @@ Public Class bAlertMaster : Inherits BusinessCommon
                 ' FillRs fills row 0, so the row added below is the one saved only when the lookup
                 ' for key 0 returns no rows.
                 Call GetRecord(0)
+                message = ""
                 Dim pRowsNew As DataRow
                 pRowsNew = rsMain.NewRow
                 rsMain.Rows.Add(pRowsNew)
