@@ -93,6 +93,7 @@ Public Class bAlertParameterLang
             Dim dr As DataRow
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
