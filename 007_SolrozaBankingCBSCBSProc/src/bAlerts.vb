@@ -205,7 +205,7 @@ Public Class bAlerts
 
     ''' <summary>
     ''' Set only by the constructor and passed to the data objects created in GetRecord,
-    ''' InsertUpdateRecord, GetPendingAlerts and UpdateSendStatus.
+    ''' InsertUpdateRecord, GetPendingAlerts, UpdateSendStatus and IsAlertAlreadySent.
     ''' </summary>
     Protected ReadOnly Property UseMobileServer() As Boolean
         Get
@@ -450,7 +450,7 @@ Public Class bAlerts
     Public Function IsAlertAlreadySent(ByVal pDailyAuto As Integer, ByVal pTrnDate As DateTime) As Boolean
         Dim vResult As Boolean = False
         Try
-            Dim objData As New CBSData.dAlerts
+            Dim objData As New CBSData.dAlerts(UseMobileServer)
             vResult = objData.IsAlertAlreadySent(pDailyAuto, pTrnDate)
             objData = Nothing
         Catch ex As Exception
