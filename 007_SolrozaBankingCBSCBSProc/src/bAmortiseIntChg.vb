@@ -349,11 +349,9 @@ Public Class bAmortiseIntChg
                         'No Breakup
                     Case 1
                         AmortiseMode = 1
-                        ' This builds the first day of the TrnDate month as text. CDate reads it
-                        ' with the current culture, so it only means day 1 where dates are written
-                        ' day first. Adding a month gives the next month start, so 15/03 becomes
-                        ' 01/04.
-                        NextAmortiseDate = "01/" & Month(CDate(TrnDate)) & "/" & Year(CDate(TrnDate))
+                        ' This builds the first day of the TrnDate month. Adding a month gives
+                        ' the next month start, so 15/03 becomes 01/04.
+                        NextAmortiseDate = DateSerial(Year(CDate(TrnDate)), Month(CDate(TrnDate)), 1)
                         NextAmortiseDate = DateAdd(DateInterval.Month, 1, CDate(NextAmortiseDate))
                     Case 3
                         AmortiseMode = 3
@@ -375,8 +373,8 @@ Public Class bAmortiseIntChg
                 SlNo = 1
                 ' Each pass writes the slice from AmortiseDate up to the next boundary and then
                 ' steps the boundary by AmortiseMode months. A bank period end that falls before
-                ' TrnDate gives zero or negative days, so that slice is skipped, but AmortiseDate
-                ' still moves on to it.
+                ' TrnDate gives zero or negative days, so that slice is skipped and AmortiseDate
+                ' stays where it is.
                 Do While CDate(TillDate) > CDate(CurrentAmortiseDate)
                     NextPattern = DateDiff(DateInterval.Day, CDate(AmortiseDate), CDate(CurrentAmortiseDate))
                     If NextPattern > 0 Then
@@ -405,8 +403,8 @@ Public Class bAmortiseIntChg
                             .Rows(0)("IsAmortised") = System.DBNull.Value
                         End With
                     End If
-                    AmortiseDate = CDate(CurrentAmortiseDate)
-                    CurrentAmortiseDate = DateAdd(DateInterval.Month, AmortiseMode, CDate(CurrentAmortiseDate))
+                    If NextPattern > 0 Then AmortiseDate = CDate(CurrentAmortiseDate)
+                    CurrentAmortiseDate = DateAdd(DateInterval.Month, AmortiseMode * SlNo, CDate(NextAmortiseDate))
                     SlNo = SlNo + 1
                 Loop
             End If
@@ -414,7 +412,7 @@ Public Class bAmortiseIntChg
             ' breakup, up to TillDate. With no breakup this is the only row, and it holds the
             ' whole TotalAmount, since its days equal TotalDays. When TillDate is not after
             ' TrnDate, no row is added, so the division is never reached.
-            If CDate(CurrentAmortiseDate) > CDate(TillDate) AndAlso CDate(AmortiseDate) < CDate(TillDate) Then
+            If CDate(CurrentAmortiseDate) >= CDate(TillDate) AndAlso CDate(AmortiseDate) < CDate(TillDate) Then
                 NextPattern = DateDiff(DateInterval.Day, CDate(AmortiseDate), CDate(TillDate))
                 CurrentAmount = (TotalAmount / TotalDays) * NextPattern
                 With rsMain
@@ -429,7 +427,7 @@ Public Class bAmortiseIntChg
                     .Rows(0)("TotalAmount") = TotalAmount
                     .Rows(0)("BaseGlPlAc") = BaseGlPlAc
                     .Rows(0)("ToGlPlAc") = ToGlPlAc
-                    .Rows(0)("TillDate") = CDate(CurrentAmortiseDate)
+                    .Rows(0)("TillDate") = CDate(TillDate)
                     .Rows(0)("CurrentAmount") = CurrentAmount
                     .Rows(0)("TreatedOn") = System.DBNull.Value
                     .Rows(0)("AmortiseVoucherNo") = System.DBNull.Value
