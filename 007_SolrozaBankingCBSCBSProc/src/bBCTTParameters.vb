@@ -192,7 +192,7 @@ Public Class bBCTTParameters
             If UpdateMode = DataUpdateEnum.Insert Then
                 ' FillRs writes only to row 0.
                 Dim row As DataRow = rsMain.NewRow()
-                rsMain.Rows.Add(row)
+                rsMain.Rows.InsertAt(row, 0)
             Else
                 ' This must run before FillRs. It reads the old values from row 0, and FillRs
                 ' overwrites them. Reversing the order would log no changes.
