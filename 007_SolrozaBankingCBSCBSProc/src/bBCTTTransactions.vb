@@ -191,14 +191,14 @@ Public Class bBCTTTransactions
             ' before saving an entry that was not loaded earlier.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                Call GetRecord(BranchCode, TrnDate, Auto_Renamed)
+                rsMain = dBCTTTransactions.GetRecord(BranchCode, TrnDate, Auto_Renamed)
             End If
             ' No change history is kept for these entries. Mode 1 appends a row, and any other
             ' mode overwrites row 0.
             If UpdateMode = 1 Then
                 Dim rsNewRow As DataRow
                 rsNewRow = rsMain.NewRow
-                rsMain.Rows.Add(rsNewRow)
+                rsMain.Rows.InsertAt(rsNewRow, 0)
             End If
             Call FillRs()
             InsertUpdateRecord = dBCTTTransactions.InsertUpdateRecord(rsMain)
