@@ -119,9 +119,10 @@ Public Class bBGReceiveCtrl
             If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then
                 rsMain = New DataTable
 
-                GetRecord()
+                rsMain = m_objBGReceiveCtrl.GetRecord("", Nothing)
             End If
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
 
