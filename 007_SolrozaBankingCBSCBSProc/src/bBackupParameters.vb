@@ -247,9 +247,9 @@ Public Class bBackupParameters
         Dim dParameters As New dBackupParameters
         Dim Count As Short = 0
         Try
-            ' Loads the record when no table is held, so the edit path has a row to compare
-            ' against.
-            If rsMain Is Nothing Then Call GetRecord(Count)
+            ' Loads the record when no loaded table is held, so the edit path has a row to
+            ' compare against.
+            If rsMain Is Nothing OrElse rsMain.Columns.Count = 0 Then rsMain = dParameters.GetRecord()
 
             ' In Add mode the new row is filled by FillRs only when it lands at index 0, so
             ' this mode expects a table with no rows yet.
@@ -295,7 +295,7 @@ Public Class bBackupParameters
                 Dim strOldBackupPath As String = IIf(IsDBNull(.Rows(0)("BackupPath")), "", .Rows(0)("BackupPath"))
                 Dim strOldRestorePath As String = IIf(IsDBNull(.Rows(0)("RestorePath")), "", .Rows(0)("RestorePath"))
                 Dim lngOldEntryOpr As Integer = IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, .Rows(0)("EntryOpr"))
-                mvarCorrOpr = IIf(IsDBNull(.Rows(0)("CorrOpr")), 0, .Rows(0)("CorrOpr"))
+                Dim lngOldCorrOpr As Integer = IIf(IsDBNull(.Rows(0)("CorrOpr")), 0, .Rows(0)("CorrOpr"))
 
                 Dim lngOldCompressBackup As Short = IIf(IsDBNull(.Rows(0)("CompressBackup")), 0, .Rows(0)("CompressBackup"))
                 Dim lngOldDailySShotAtDE As Short = IIf(IsDBNull(.Rows(0)("DailySShotAtDE")), 0, .Rows(0)("DailySShotAtDE"))
@@ -336,6 +336,11 @@ Public Class bBackupParameters
                     If lngOldEntryOpr <> EntryOpr Then
                         blnChanged = True
                         .AddChanges(9999, g_ScrollNo, "BackupParameters", "EntryOpr", CStr(lngOldEntryOpr), "Old EntryOpr: " & lngOldEntryOpr, CStr(EntryOpr), "New EntryOpr: " & EntryOpr, 0, 0, _
+                    g_sysDate, mvarEntryOpr, 0, 0, mvarCorrOpr, DBNull.Value, shtFlag, 0, 0, Nothing)
+                    End If
+                    If lngOldCorrOpr <> CorrOpr Then
+                        blnChanged = True
+                        .AddChanges(9999, g_ScrollNo, "BackupParameters", "CorrOpr", CStr(lngOldCorrOpr), "Old CorrOpr: " & lngOldCorrOpr, CStr(CorrOpr), "New CorrOpr: " & CorrOpr, 0, 0, _
                     g_sysDate, mvarEntryOpr, 0, 0, mvarCorrOpr, DBNull.Value, shtFlag, 0, 0, Nothing)
                     End If
                     If lngOldCompressBackup <> CompressBackup Then
