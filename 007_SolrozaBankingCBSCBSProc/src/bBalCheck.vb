@@ -61,8 +61,8 @@ Public Class bBalCheck
         End Try
     End Function
     ''' <summary>
-    ''' Creates records in a fixed order: GL/PL, account master, then deposits. Each call overwrites
-    ''' bResult, so callers must rely on exceptions rather than the return value.
+    ''' Creates records in a fixed order: GL/PL, account master, then deposits. Returns True only
+    ''' when all three calls succeed.
     ''' </summary>
     Public Function CreateBalCheckRecords(ByVal WorkingDate As Date) As Boolean
         Dim bResult As Boolean
@@ -70,9 +70,10 @@ Public Class bBalCheck
 
             objBalCheck = New Solroza.Banking.CBS.CBSData.dBalCheck
             bResult = objBalCheck.CreateBalCheckRecordsForGLPL(WorkingDate)
-            bResult = objBalCheck.CreateBalCheckRecordsForAccountMaster(WorkingDate)
-            bResult = objBalCheck.CreateBalCheckRecordsForDeposit(WorkingDate)
+            bResult = objBalCheck.CreateBalCheckRecordsForAccountMaster(WorkingDate) And bResult
+            bResult = objBalCheck.CreateBalCheckRecordsForDeposit(WorkingDate) And bResult
             objBalCheck = Nothing
+            CreateBalCheckRecords = bResult
         Catch excep As Exception
             Throw LANVOVEXError(excep, "CreateBalCheckRecords", gModuleName)
         End Try
