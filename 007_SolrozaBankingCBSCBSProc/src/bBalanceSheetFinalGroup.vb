@@ -195,15 +195,15 @@ Public Class bBalanceSheetFinalGroup
                 rsMain = New DataTable
                 ' The arguments follow GetRecord's order: final group code, sub-group code, group
                 ' ID. Swapping them loads the wrong row or none.
-                GetRecord(Me.FinalGroupCode, Me.SubGroupCode, Me.GroupID)
+                rsMain = ds.GetRecord(Me.FinalGroupCode, Me.SubGroupCode, Me.GroupID, "")
             End If
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim NewRow As DataRow
-                ' FillRs writes row 0, so this new row is the one filled only when the loaded
-                ' table was empty.
+                ' FillRs writes row 0, so this new row is placed first and any loaded row
+                ' is left as it was.
                 NewRow = rsMain.NewRow
-                rsMain.Rows.Add(NewRow)
+                rsMain.Rows.InsertAt(NewRow, 0)
             End If
             FillRs()
             bStatus = ds.InsertUpdateRecord(rsMain)
