@@ -207,6 +207,7 @@ Public Class bBalanceSheetGroupMst
 
             If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 Dim dRow As DataRow
+                rsMain.Rows.Clear()
                 dRow = rsMain.NewRow
                 rsMain.Rows.Add(dRow)
             End If
