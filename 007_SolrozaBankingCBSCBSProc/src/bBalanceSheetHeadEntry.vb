@@ -125,7 +125,7 @@ Public Class bBalanceSheetHeadEntry
             dData = New dBalanceSheetHeadEntry
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                Call GetRecord(Me.Code)
+                rsMain = dData.GetRecord(Me.Code, "")
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
