@@ -394,7 +394,7 @@ Public Class bBankMaster
 				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "Address3", strAddress3, "Old Address3 : " & strAddress3, Address3, "New Address3 : " & Address3, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
 			
-			If strCity <> City Then
+			If strCity.Trim <> City.Trim Then
 				bDataChanged = True
 				objBatchCBS.AddChanges(intTermID, iBatchID, "BankMaster", "City", strCity, "Old City : " & strCity, City, "New City : " & City, Code, 0, objAlttime, LastCorrectionOpr, 0, 0, 0, DBNull.Value, 0, 0, Val(CStr(intOprID)))
 			End If
