@@ -214,10 +214,10 @@ ChqDateNotBlank:
 
                         With objUdailyTran
 
-                            .Supervisor = .Supervisor
-                            .AuthorisationNode = .AuthorisationNode
+                            .Supervisor = objCleartrans.Supervisor
+                            .AuthorisationNode = objCleartrans.EntryNode
                             .AuthorisationTime = DateTime.Now
-                            .ModuleCode = .ModuleCode
+                            .ModuleCode = objCleartrans.ModuleCode
                             .PassTrnMessages = ""
                             ' The split comes from the fields set by FillLoanInfoCommon just
                             ' above.
@@ -236,7 +236,7 @@ ChqDateNotBlank:
                         If Not objUdailyTran.PassTrn(.BranchCode, .TrnAuto, EnumClass.AuthoIDEnum.Supervisor, False) Then
                             VoucherNo = 0
                             PostDailyTrans = False
-                            ErrorStr += .ErrorStr
+                            ErrorStr += objUdailyTran.ErrorStr
                         Else
                             ' Scroll and batch are kept so the next posting from this object joins
                             ' the same scroll and batch.
@@ -408,19 +408,19 @@ ChqDateNotBlank:
                         sngReceivablePrinciple = decRecAmount
                     Else
                         ' Priority is charges, penal, interest, then principal. Penal and interest
-                        ' are cut only when one alone exceeds the whole amount, and then get what
-                        ' is left after the heads before them. Example: 1000 against charges 100,
+                        ' are cut when one exceeds what is left after the heads before them, and
+                        ' then get that remainder. Example: 1000 against charges 100,
                         ' penal 150 and interest 400 gives principal 350. 120 against the same
                         ' gives charges 100, penal 20, interest 0 and principal 0.
                         If sngReceivableCharges > decRecAmount Then sngReceivableCharges = decRecAmount
                         sngDueCharges = (sngDueCharges - SngRecCharges7) - sngReceivableCharges
-                        If sngReceivablePenal > decRecAmount Then
+                        If sngReceivablePenal > decRecAmount - sngReceivableCharges Then
                             sngReceivablePenal = decRecAmount - sngReceivableCharges
 
                             If sngReceivablePenal < 0 Then sngReceivablePenal = 0
                         End If
                         sngDuePenal = (sngDuePenal - sngRecPenal) - sngReceivablePenal
-                        If sngReceivableInterest > decRecAmount Then
+                        If sngReceivableInterest > decRecAmount - (sngReceivableCharges + sngReceivablePenal) Then
                             sngReceivableInterest = decRecAmount - (sngReceivableCharges + sngReceivablePenal)
                             If sngReceivableInterest < 0 Then sngReceivableInterest = 0
                         End If
