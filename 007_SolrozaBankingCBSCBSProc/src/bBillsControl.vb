@@ -545,12 +545,12 @@ Public Class bBillsControl
                 rsMain = dBillsControl.GetRecForBaseAndCallingCode(BaseType, callingCode, "")
                 If rsMain.Rows.Count = 0 Then
                     ' The table fetched for code "99" supplies the columns for a new row. FillRs
-                    ' and the history call below only touch Rows(0), so the new row sits at index
-                    ' 0 only when this lookup returns no rows. An Edit that reaches this path gets
+                    ' and the history call below only touch Rows(0), so the new row is inserted at
+                    ' index 0. An Edit that reaches this path gets
                     ' no "New Code" history entry, because that entry is written only in Add mode.
                     rsMain = dBillsControl.GetRecord("99", "")
                     drNEW = rsMain.NewRow
-                    rsMain.Rows.Add(drNEW)
+                    rsMain.Rows.InsertAt(drNEW, 0)
                 Else
                     ' Per-field history is written only when the stored row was found. An Add, or
                     ' an Edit that found no match, produces no per-field entries.
@@ -562,7 +562,7 @@ Public Class bBillsControl
                 ' calling code already exists.
                 rsMain = dBillsControl.GetRecord("99", "")
                 drNEW = rsMain.NewRow
-                rsMain.Rows.Add(drNEW)
+                rsMain.Rows.InsertAt(drNEW, 0)
             End If
             ' FillRs must run after RecordChanges. RecordChanges reads the stored values from row
             ' 0 of rsMain, and once FillRs overwrites that row the old and new values would match
@@ -688,7 +688,7 @@ Public Class bBillsControl
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0072") & "|"
                     IsValid = False
                 End If
-                If Not objAccount.GetRecord(BCPOIssueGLAc, Nothing, 0, 0, True, True) Then
+                If Not objAccount.GetRecord(OthBankDDIssueGLAc, Nothing, 0, 0, True, True) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0073") & "|"
                     IsValid = False
                 End If
@@ -990,6 +990,8 @@ Public Class bBillsControl
                 oldControltype = IIf(IsDBNull(.Rows(0)("Controltype")), 0, .Rows(0)("Controltype"))
 
                 oldCashGLAccount = IIf(IsDBNull(.Rows(0)("CashGLAccount")), 0, .Rows(0)("CashGLAccount"))
+                ' HOGLAc is not stored in the row, so its old value is the current one.
+                oldHOGLAc = HOGLAc
 
                 objChangeHistory = New bChangeHistory
                 ' Code is reset to the stored code, so every history entry is keyed on the
