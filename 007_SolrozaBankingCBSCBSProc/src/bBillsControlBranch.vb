@@ -442,16 +442,19 @@ Public Class bBillsControlBranch
         Try
             If BaseType = 0 Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0075") & "|"
+                IsValid = False
                 Exit Function
             End If
             If callingCode = "" Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0075") & "|"
+                IsValid = False
                 Exit Function
             End If
 
-            If Not mBillsControl.GetRecForBaseAndCallingCode(BaseType, callingCode) Then ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0076") & "|"
+            If Not mBillsControl.GetRecForBaseAndCallingCode(BaseType, callingCode) Then ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0076") & "|" : IsValid = False
             If Code = 0 Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0077") & "|"
+                IsValid = False
                 Exit Function
             End If
 
@@ -514,50 +517,50 @@ Public Class bBillsControlBranch
         Try
             With Me
                 If String.IsNullOrEmpty(.SelfBrAdvSubTrfCode) OrElse .SelfBrAdvSubTrfCode.Trim = "" Then
-                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0082")
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0082") + "|"
                     fValidICCCtrl = False
                 Else
                     If Len(Trim(.SelfBrAdvSubTrfCode)) > 2 Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0083")
+                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0083") + "|"
                         fValidICCCtrl = False
                     End If
                 End If
 
                 If String.IsNullOrEmpty(.SelfBrDDIssueSchdNo) OrElse .SelfBrDDIssueSchdNo.Trim = "" Then
-                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0084")
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0084") + "|"
                     fValidICCCtrl = False
                 Else
                     If Len(Trim(.SelfBrDDIssueSchdNo)) > 2 Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0085")
+                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0085") + "|"
                         fValidICCCtrl = False
                     End If
                 End If
                 If String.IsNullOrEmpty(.SelfBrAdvSchdNo) OrElse .SelfBrAdvSchdNo.Trim = "" Then
-                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0086")
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0086") + "|"
                     fValidICCCtrl = False
                 Else
                     If Len(Trim(.SelfBrAdvSchdNo)) > 2 Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0087")
+                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0087") + "|"
                         fValidICCCtrl = False
                     End If
                 End If
                 If String.IsNullOrEmpty(.SelfBrDDIssueSubTrfCode) OrElse .SelfBrDDIssueSubTrfCode.Trim = "" Then
-                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0088")
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0088") + "|"
                     fValidICCCtrl = False
                 Else
                     If Len(Trim(.SelfBrDDIssueSubTrfCode)) > 2 Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0089")
+                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0089") + "|"
                         fValidICCCtrl = False
                     End If
                 End If
                 ' PartyNature is the last check, so leaving early here skips nothing.
                 If String.IsNullOrEmpty(.PartyNature) OrElse .PartyNature.Trim = "" Then
-                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0090")
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0090") + "|"
                     fValidICCCtrl = False
                     Exit Function
                 Else
                     If Len(Trim(.PartyNature)) > 2 Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0091")
+                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.CommonResource, "Msg0091") + "|"
                         fValidICCCtrl = False
                     End If
                 End If
@@ -678,8 +681,6 @@ Public Class bBillsControlBranch
             If IntPostagePattern <> defpostagepattern Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "defpostagepattern", CStr(IntPostagePattern), "Old defpostagepattern : " & CStr(IntPostagePattern), CStr(defpostagepattern), "New defpostagepattern : " & defpostagepattern, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
             If IntContinuationPattern <> defchargespattern Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "defchargespattern", CStr(IntContinuationPattern), "Old defchargespattern : " & CStr(IntContinuationPattern), CStr(defchargespattern), "New defchargespattern : " & defchargespattern, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
             If DecimalChargePerReminder <> chargeperreminder Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "chargeperreminder", CStr(DecimalChargePerReminder), "Old chargeperreminder : " & CStr(DecimalChargePerReminder), CStr(chargeperreminder), "New chargeperreminder : " & chargeperreminder, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
-
-            If intChequeReturnPattern <> defchqreturnpattern Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "defchqreturnpattern", CStr(intChequeReturnPattern), "Old defchqreturnpattern : " & CStr(intChequeReturnPattern), CStr(defchqreturnpattern), "New defchqreturnpattern : " & defchqreturnpattern, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
 
             If intChequeReturnPattern <> defchqreturnpattern Then bDataChanged = True : mModifiedData.AddChanges(BranchCode, iBatchID, "BillsControlBranch", "defchqreturnpattern", CStr(intChequeReturnPattern), "Old defchqreturnpattern : " & CStr(intChequeReturnPattern), CStr(defchqreturnpattern), "New defchqreturnpattern : " & defchqreturnpattern, Code, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, lReferenceNo, 0, Val(lCorrectionFinYear), Nothing)
             ' In VB string comparison Nothing equals "", so a property left as Nothing matches a
