@@ -115,7 +115,7 @@ Public Class bBimbMaster
             row("Denomination") = IIf(Me.Denomination <= 0, DBNull.Value, Me.Denomination)
             row("NoOfNotes") = IIf(Me.NoOfNotes <= 0, DBNull.Value, Me.NoOfNotes)
             row("Operator") = IIf(Me.OperatorID <= 0, DBNull.Value, Me.OperatorID)
-            row("EntryTime") = IIf(IsDateNull(Me.EntryTime) = True, Nothing, Me.EntryTime)
+            row("EntryTime") = IIf(IsDateNull(Me.EntryTime) = True, DBNull.Value, Me.EntryTime)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", gModuleName)
         End Try
