@@ -636,6 +636,7 @@ Public Class bBlackListedCustomers
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 
+                rsMain.Rows.Clear()
                 Rs = rsMain.NewRow
                 rsMain.Rows.Add(Rs)
 
@@ -648,6 +649,7 @@ Public Class bBlackListedCustomers
                 If Not blnPass Then
                     RecordChanges()
                 End If
+                blnPass = False
             End If
 
 
@@ -829,7 +831,7 @@ Public Class bBlackListedCustomers
         Dim rsTemp As dBlackListedCustomers
 
         rsTemp = New dBlackListedCustomers
-        GetRecForName = rsTemp.GetRecForName(FirstName, MiddleName, LastName, "")
+        GetRecForName = rsTemp.GetRecForName(FirstName, MiddleName, LastName, strFatherName)
 
 		rsTemp = Nothing
 	End Function
