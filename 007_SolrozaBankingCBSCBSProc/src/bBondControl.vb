@@ -270,7 +270,7 @@ Public Class bBondControl
             ' A missing description does not stop validation. The account checks still run, so one
             ' call reports every problem found.
             If String.IsNullOrEmpty(Description) OrElse Description.Trim.Length = 0 Then
-                ErrorStr = "Description is required."
+                ErrorStr = "Description is required.|"
             End If
             objAcc = New bAccounts
 
@@ -362,6 +362,7 @@ Public Class bBondControl
                 ' row is appended. FillRs only writes Rows(0), so the new row is filled only when
                 ' that lookup returns no rows.
                 GetRecord(0)
+                ErrorStr = ""
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             FillRs()
