@@ -428,18 +428,18 @@ Public Class bBorrowerMaster
                 .Rows(0).Item("Salary") = IIf(Salary = 0, DBNull.Value, Salary)
                 .Rows(0).Item("ITOaNo") = IIf(ITOaNo = "", DBNull.Value, ITOaNo)
                 .Rows(0).Item("SSINumber") = IIf(SSINumber = "", DBNull.Value, SSINumber)
-                ' Dates are tested against "", not against DBNull.Value. A date left as "" is
-                ' saved as null, and any other value is written as it stands.
-                .Rows(0).Item("SSIDate") = IIf(SSIDate = "", DBNull.Value, SSIDate)
+                ' A date left as "", Nothing or DBNull.Value is saved as null, and any other
+                ' value is written as it stands.
+                .Rows(0).Item("SSIDate") = IIf(IsBlankDate(SSIDate), DBNull.Value, SSIDate)
                 .Rows(0).Item("CSTNumber") = IIf(CSTNumber = "", DBNull.Value, CSTNumber)
-                .Rows(0).Item("CSTDate") = IIf(CSTDate = "", DBNull.Value, CSTDate)
+                .Rows(0).Item("CSTDate") = IIf(IsBlankDate(CSTDate), DBNull.Value, CSTDate)
                 .Rows(0).Item("ExciseNumber") = IIf(ExciseNumber = "", DBNull.Value, ExciseNumber)
                 .Rows(0).Item("Exporter") = IIf(Exporter = "", DBNull.Value, Exporter)
                 .Rows(0).Item("CompanyRegistrationNumber") = IIf(CompanyRegistrationNumber = "", DBNull.Value, CompanyRegistrationNumber)
                 .Rows(0).Item("AuthorisedCapital") = IIf(AuthorisedCapital = 0, DBNull.Value, AuthorisedCapital)
                 .Rows(0).Item("PaidUpCapital") = IIf(PaidUpCapital = 0, DBNull.Value, PaidUpCapital)
                 .Rows(0).Item("SebiNumber") = IIf(SebiNumber = "", DBNull.Value, SebiNumber)
-                .Rows(0).Item("SebiDate") = IIf(SebiDate = "", DBNull.Value, SebiDate)
+                .Rows(0).Item("SebiDate") = IIf(IsBlankDate(SebiDate), DBNull.Value, SebiDate)
                 .Rows(0).Item("BrokerNumber") = IIf(BrokerNumber = "", DBNull.Value, BrokerNumber)
                 .Rows(0).Item("DrivinglicenceNumber") = IIf(DrivinglicenceNumber = "", DBNull.Value, DrivinglicenceNumber)
                 .Rows(0).Item("Car1") = IIf(Car1 = "", DBNull.Value, Car1)
@@ -456,6 +456,10 @@ Public Class bBorrowerMaster
             Throw LANVOVEXError(ex, cProcName, gModuleName)
         End Try
     End Sub
+
+    Private Function IsBlankDate(ByVal value As Object) As Boolean
+        Return value Is Nothing OrElse IsDBNull(value) OrElse (TypeOf value Is String AndAlso CStr(value) = "")
+    End Function
 
     ''' <summary>
     ''' Returns True only when the data layer finds at least one row for CustomerID. Otherwise it
@@ -502,20 +506,19 @@ Public Class bBorrowerMaster
 
             ' If GetRecord was never called, this loads the stored row so FillRs has a row to
             ' write into. If no row exists and the mode is not insert, FillRs throws on Rows(0).
-            If rsMain Is Nothing Then
+            If rsMain Is Nothing AndAlso UpdateMode <> DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 Call GetRecord(CustomerCode)
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
-                ' Reloads the table so NewRow gets the right columns. If the reload finds a row,
-                ' GetRecord also calls FillProperties, which replaces the current property values
-                ' with the stored ones.
-                Call GetRecord(CustomerCode)
+                ' Reloads the table so NewRow gets the right columns, without touching the
+                ' current property values, and drops any loaded rows.
+                rsMain = lDB.GetRecord(CustomerCode, "")
+                rsMain.Clear()
 
                 lNewRow = rsMain.NewRow
-                ' The new row goes to the end of the table. It is Rows(0), the row FillRs fills,
-                ' only when the reload returned no rows.
+                ' The new row is the only row, so it is Rows(0), the row FillRs fills.
                 rsMain.Rows.Add(lNewRow)
             End If
 
