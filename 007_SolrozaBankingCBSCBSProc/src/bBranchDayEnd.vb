@@ -159,9 +159,9 @@ Public Class bBranchDayEnd
 
                 ret = dBranchMaster.InsertUpdateRecord(DataUpdateEnum.Update)
                 ' The day-end data is generated only after the lock and closing time are saved. A
-                ' failed save still runs GenDataForBranchDayend, but the method then returns
+                ' failed save skips GenDataForBranchDayend, and the method then returns
                 ' False.
-                dBranchMaster.GenDataForBranchDayend(BranchID, UserId, dBranchMaster.WorkingDate)
+                If ret Then dBranchMaster.GenDataForBranchDayend(BranchID, UserId, dBranchMaster.WorkingDate)
                 dBranchMaster = Nothing
                 ' Return error if any failure
                 If ret = True Then
@@ -450,7 +450,7 @@ Public Class bBranchDayEnd
                 If dtPLData.Rows.Count Then
                     For Each dr As DataRow In dtPLData.Rows
                         RaiseEvent NotifyUserEventMsg("Processing GL A/c# " & dr("AcNo") & " of Branch# " & dr("BranchCode"))
-                        GeneratePLInitEntry(dblPLInitGLACno, dr("BranchCode"), pWorkingDate, pOpr, pTerminalId, dr("AcNo"), IIf(IsDBNull(dr("ClosingBalance")) = True, 0, dr("ClosingBalance")))
+                        GenerateDraftGLInitEntry(dblPLInitGLACno, dr("BranchCode"), pWorkingDate, pOpr, pTerminalId, dr("AcNo"), IIf(IsDBNull(dr("ClosingBalance")) = True, 0, dr("ClosingBalance")))
                     Next
                 Else
                     RaiseEvent NotifyUserEventMsg("No Record Found To Initialise PL Accounts")
