@@ -947,14 +947,14 @@ Partial Public Class bBranchMaster
                     bDataChanged = True
                     objChangeHistory.AddChanges(FROMBRANCHCODE, iBatchID, "BranchMaster", "AuditFreq", basGen.GetShortValue(rsMain.Rows(0).Item("AuditFreq")), "Old AuditFreq : " & basGen.GetShortValue(rsMain.Rows(0).Item("AuditFreq")), AuditFreq, "New AuditFreq : " & AuditFreq, Code, 0, tmpDate, LastCorrectionOpr, LastCorrectionOpr, 1, CShort(CorrectedNode), DBNull.Value, Code, 0, Nothing, Nothing)
                 End If
-                ' Compared as dates only when both sides hold a date. Any other mix takes the Else
-                ' branch, which compares the raw stored object instead.
+                ' Compared as dates only when both sides hold a date. Any other mix, except both
+                ' sides empty, takes the Else branch, which compares the raw stored object instead.
                 If IsDateNull(rsMain.Rows(0).Item("LastAuditDate")) = False AndAlso IsDateNull(LastAuditDate) = False Then
                     If CDate(rsMain.Rows(0).Item("LastAuditDate")) <> LastAuditDate Then
                         bDataChanged = True
-                        objChangeHistory.AddChanges(FROMBRANCHCODE, iBatchID, "AccountType", "LastAuditDate", rsMain.Rows(0).Item("LastAuditDate"), "Old LastAuditDate : " & rsMain.Rows(0).Item("LastAuditDate"), LastAuditDate, "New LastAuditDate : " & LastAuditDate, Code, 0, tmpDate, LastCorrectionOpr, LastCorrectionOpr, 1, CShort(CorrectedNode), DBNull.Value, Code, 0, Nothing, Nothing)
+                        objChangeHistory.AddChanges(FROMBRANCHCODE, iBatchID, "BranchMaster", "LastAuditDate", rsMain.Rows(0).Item("LastAuditDate"), "Old LastAuditDate : " & rsMain.Rows(0).Item("LastAuditDate"), LastAuditDate, "New LastAuditDate : " & LastAuditDate, Code, 0, tmpDate, LastCorrectionOpr, LastCorrectionOpr, 1, CShort(CorrectedNode), DBNull.Value, Code, 0, Nothing, Nothing)
                     End If
-                Else
+                ElseIf IsDateNull(rsMain.Rows(0).Item("LastAuditDate")) = False OrElse IsDateNull(LastAuditDate) = False Then
                     If IsDateNull(LastAuditDate) Then LastAuditDate = System.DateTime.MinValue
                     If (rsMain.Rows(0).Item("LastAuditDate").Equals(LastAuditDate)) = False Then
                         bDataChanged = True
