@@ -390,7 +390,7 @@ Public Class bBudgetAppropriation
             ' the table's first row. For an update, rsMain must already hold the loaded row.
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dr As DataRow = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
             FillRs()
 
