@@ -304,8 +304,8 @@ Public Class bBudgetPraposal
                 .Rows(0)("NextYearEstimatedBudget") = Iif(NextYearEstimatedBudget = 0, 0, NextYearEstimatedBudget)
 
                 .Rows(0)("NextYearApprovedBudget") = Iif(NextYearApprovedBudget = 0, 0, NextYearApprovedBudget)
-                .Rows(0)("IncreaseDecreaseReason") = Iif(IncreaseDecreaseReason = "", 0, IncreaseDecreaseReason)
-                .Rows(0)("ApprovalRemarks") = Iif(ApprovalRemarks = "", 0, ApprovalRemarks)
+                .Rows(0)("IncreaseDecreaseReason") = Iif(IncreaseDecreaseReason = "", "", IncreaseDecreaseReason)
+                .Rows(0)("ApprovalRemarks") = Iif(ApprovalRemarks = "", "", ApprovalRemarks)
 
                 .Rows(0)("Opr") = Iif(Opr = 0, DBNull.Value, Opr)
                 .Rows(0)("Spr") = Iif(Spr = 0, DBNull.Value, Spr)
@@ -375,18 +375,18 @@ Public Class bBudgetPraposal
         Dim dbBudgetPraposal As dBudgetPraposal
         Try
             dbBudgetPraposal = New dBudgetPraposal
-            ' The empty DataTable created here has no columns, which FillRs needs. GetRecord
-            ' replaces it with the table returned by the data layer, looked up by the current
+            ' The empty DataTable created here has no columns, which FillRs needs. It is
+            ' replaced with the table returned by the data layer, looked up by the current
             ' BudgetYear, BranchCode and BudgetId.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(BudgetYear, BranchCode, BudgetId)
+                rsMain = dbBudgetPraposal.GetRecord(BudgetYear, BranchCode, BudgetId, "")
             End If
             ' Other modes add no row, so an update writes over the loaded row 0.
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim mrow As DataRow
                 mrow = rsMain.NewRow
-                rsMain.Rows.Add(mrow)
+                rsMain.Rows.InsertAt(mrow, 0)
             End If
             FillRs()
             InsertUpdateRecord = dbBudgetPraposal.InsertUpdateRecord(rsMain)
