@@ -310,7 +310,7 @@ Public Class bBullionParameters
                     If BranchCodeOld <> Me.BranchCode Then
                         ChangesMade = True
 
-                        .AddChanges(9999, loopA, "BullionParameters", "BranchCode", BranchCodeOld, "Old BranchCode: " & BranchCodeOld, Me.BranchCode, "New BranchCode: " & Me.BranchCode, 0.0#, 0, dCurrentDate, Me.BranchCode, 0, 0, CShort(Me.Node), System.DBNull.Value, Me.mvarBullionType, 0.0#, 0, Nothing)
+                        .AddChanges(9999, loopA, "BullionParameters", "BranchCode", BranchCodeOld, "Old BranchCode: " & BranchCodeOld, Me.BranchCode, "New BranchCode: " & Me.BranchCode, 0.0#, 0, dCurrentDate, Me.Opr, 0, 0, CShort(Me.Node), System.DBNull.Value, Me.mvarBullionType, 0.0#, 0, Nothing)
                     End If
                 End With
             End With
