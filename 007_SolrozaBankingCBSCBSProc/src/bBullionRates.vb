@@ -223,9 +223,9 @@ Public Class bBullionRates
             dr("EntryTime") = GetDateForDB(EntryTime)
             dr("EntryOpr") = EntryOpr
             dr("EntryNode") = EntryNode
-            ' The currency column is always written as USD, whatever CurrencyCode holds.
-            ' CurrencyCode is only read by the comparison in RecordChanges.
-            dr("CurrencyCode") = "USD"
+            ' The currency column is written from CurrencyCode, and falls back to USD when it is empty.
+            ' RecordChanges also compares CurrencyCode with the loaded value.
+            dr("CurrencyCode") = If(String.IsNullOrEmpty(CurrencyCode), "USD", CurrencyCode)
             dr("BooleanCategory") = BooleanCategory
             dr("Margin") = Margin
 
