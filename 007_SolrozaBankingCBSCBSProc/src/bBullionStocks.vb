@@ -380,9 +380,9 @@ Public Class bBullionStocks
                 If IsDateNull(ValueDate) Then ValueDate = System.DBNull.Value
                 If Not rsMain.Rows(0).Item("ValueDate").Equals(ValueDate) Then
                     bDataChanged = True
-                    oChange.AddChanges(CorrectedBranchCode, iBatchID, "BullionStocks", "ValueDate", CStr(rsMain.Rows(0).Item("ValueDate")) _
+                    oChange.AddChanges(CorrectedBranchCode, iBatchID, "BullionStocks", "ValueDate", If(IsDBNull(rsMain.Rows(0).Item("ValueDate")), String.Empty, CStr(rsMain.Rows(0).Item("ValueDate"))) _
                                         , "Old ValueDate : " & rsMain.Rows(0).Item("ValueDate") _
-                                        , CStr(ValueDate) _
+                                        , If(IsDBNull(ValueDate), String.Empty, CStr(ValueDate)) _
                                         , "New ValueDate : " & ValueDate _
                                         , BullionType _
                                         , 0 _
