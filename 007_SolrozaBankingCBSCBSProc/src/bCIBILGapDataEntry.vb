@@ -440,12 +440,13 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
             ' that table's column layout.
             If (rsMain Is Nothing) Or (UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert) Then
                 rsMain = New DataTable
-                GetRecord(AutoNo)
+                rsMain = dmCIBILGapDataEntry.GetRecord(AutoNo, Nothing)
             End If
 
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
-                ' The new row is appended to the table returned by the data layer. It does not
-                ' replace any row already there.
+                ' Any row returned by the data layer is dropped from the table first, so the new
+                ' row becomes the first row.
+                rsMain.Rows.Clear()
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             Else
@@ -568,7 +569,7 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 If CStr(shContractNegativeStatus) <> CStr(ContractNegativeStatus) Then
                     bDataChanged = True
                     'C 1630 check and record chnages in DB
-                    bhistory.AddChanges(shIndex, iBatchID, "ContractNegativeStatus", "ContractNegativeStatus", CStr(shContractNegativeStatus), "Old ContractNegativeStatus : " & CStr(shContractNegativeStatus), CStr(ContractNegativeStatus), "New ContractNegativeStatus : " & CStr(ContractNegativeStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
+                    bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "ContractNegativeStatus", CStr(shContractNegativeStatus), "Old ContractNegativeStatus : " & CStr(shContractNegativeStatus), CStr(ContractNegativeStatus), "New ContractNegativeStatus : " & CStr(ContractNegativeStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 ' VB string comparison treats Nothing as equal to "". A text property never
@@ -695,10 +696,10 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
     ''' </summary>
     Public Function PassReject(ByVal acno As Long, ByVal iSpr As Integer, ByVal workingDate As Object, ByVal intPassReject As Enums.EnumClass.TransactionPassRejectEnum) As Boolean
         Try
-            ' The result is set to True before the lookup. Neither a missing record nor a False
-            ' result from InsertUpdateRecord changes it; only an exception leaves this method
+            ' The result is set to False before the lookup. It becomes True only when the record
+            ' is found and InsertUpdateRecord succeeds; only an exception leaves this method
             ' early.
-            PassReject = True
+            PassReject = False
             If GetRecord(acno) Then
                 AuthorisedDate = workingDate
                 SupervisorId = iSpr
