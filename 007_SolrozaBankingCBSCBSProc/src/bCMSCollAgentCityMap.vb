@@ -365,8 +365,8 @@ Public Class bCMSCollAgentCityMap
                 ' A stored DBNull counts as 0 here, so a null city and a new code of 0 log
                 ' nothing.
                 If IIf(IsDBNull(.Rows(0)("CityCode")), 0, .Rows(0)("CityCode")) <> CityCode Then
-                    ' An error while adding the CityCode entry is discarded, so the save goes
-                    ' ahead without it.
+                    ' An error while adding the CityCode entry is passed on, so the save does
+                    ' not go ahead without it.
                     Try
                         objChangeHistory.AddChanges(0, lTN, "CMSCollAgentCityMap", "CityCode",
                                         IIf(IsDBNull(.Rows(0)("CityCode")), "", .Rows(0)("CityCode")),
@@ -375,6 +375,7 @@ Public Class bCMSCollAgentCityMap
                                         "New Residence CityCode:" & CityCode, CityCode, 0, Me.WorkingDate, Me.CorrectionOpr, 0, 0, 0, System.DBNull.Value, Me.CollectionAgentCode)
                         RecordChanges = True
                     Catch
+                        Throw
                     End Try
                 End If
 
