@@ -383,7 +383,7 @@ Public Class bCMSCollAgentMast
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0)("OpenDate")), Nothing, .Rows(0)("OpenDate")) <> OpenDate Then
-                    objHistory.AddChanges(0, lngBatch, strTable, "OpenDate", CStr(IIf(IsDBNull(.Rows(0)("OpenDate")), "", .Rows(0)("OpenDate"))), CStr("Old Residence OpenDate:" & IIf(IsDBNull(.Rows(0)("OpenDate")), "", .Rows(0)("OpenDate"))), CStr(OpenDate), CStr("New Residence OpenDate:" & OpenDate), Me.CollectionAgentCode, 0, Me.WorkingDate, 0, 0, 0, 0, DBNull.Value, Me.CollectionAgentCode, 0, Nothing, Nothing)
+                    objHistory.AddChanges(0, lngBatch, strTable, "OpenDate", CStr(IIf(IsDBNull(.Rows(0)("OpenDate")), "", .Rows(0)("OpenDate"))), CStr("Old Residence OpenDate:" & IIf(IsDBNull(.Rows(0)("OpenDate")), "", .Rows(0)("OpenDate"))), CStr(OpenDate), CStr("New Residence OpenDate:" & OpenDate), Me.CollectionAgentCode, 0, Me.WorkingDate, Me.CorrectionOpr, 0, 0, 0, DBNull.Value, Me.CollectionAgentCode, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
             End With
@@ -424,11 +424,12 @@ Public Class bCMSCollAgentMast
             If GetRecord(pAgent) Then
                 rsMain.Rows(0)("Supervisor") = pSpr
                 ' A nonzero CorrectionOpr marks the entry as a correction, so the authoriser is
-                ' recorded as CorrectionSpr. In both branches the authoriser is compared with
-                ' OperatorId, which GetRecord loaded from the Operator column.
+                ' recorded as CorrectionSpr. In that branch the authoriser is compared with
+                ' CorrectionOpr; otherwise with OperatorId, which GetRecord loaded from the
+                ' Operator column.
                 If rsMain.Rows(0)("CorrectionOpr") <> 0 Then
                     rsMain.Rows(0)("CorrectionSpr") = pSpr
-                    If rsMain.Rows(0)("CorrectionSpr") = OperatorId Then
+                    If rsMain.Rows(0)("CorrectionSpr") = CorrectionOpr Then
                         strError = "Correction Operator and Authoriser can not be same|"
                         ' Leaving here returns False with strError set and nothing saved. The
                         ' Supervisor and CorrectionSpr values written above stay only in the
