@@ -513,9 +513,9 @@ Public Class bCMSDailyCollection
         Try
             ErrorStr = ""
 
-            ' Each later message is appended with a trailing "|" so the caller can split the
+            ' Each message is appended with a trailing "|" so the caller can split the
             ' list.
-            If BranchCode <= 0 Then ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0578")
+            If BranchCode <= 0 Then ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0578") & "|"
             If IsNothing(CurrencyCode) OrElse CurrencyCode.Trim.Length = 0 Then ErrorStr += GetBusinessMessage(BusinessResource.TransResource, "Trn0579") & "|"
             If CollAgentCode <= 0 Then
                 ErrorStr += GetBusinessMessage(BusinessResource.TransResource, "Trn0580") & "|"
