@@ -343,10 +343,10 @@ Public Class bCMSPickupPointMst
             rsTemp = rsMain
 
             rsTemp.Rows(0).Item("Code") = IIf(Code = 0, 0, Code)
-            rsTemp.Rows(0).Item("Name") = IIf(Name = "", 0, Name)
-            rsTemp.Rows(0).Item("Add1") = IIf(Add1 = "", 0, Add1)
-            rsTemp.Rows(0).Item("Add2") = IIf(Add2 = "", 0, Add2)
-            rsTemp.Rows(0).Item("Add3") = IIf(Add3 = "", 0, Add3)
+            rsTemp.Rows(0).Item("Name") = IIf(Name = "", "", Name)
+            rsTemp.Rows(0).Item("Add1") = IIf(Add1 = "", "", Add1)
+            rsTemp.Rows(0).Item("Add2") = IIf(Add2 = "", "", Add2)
+            rsTemp.Rows(0).Item("Add3") = IIf(Add3 = "", "", Add3)
             rsTemp.Rows(0).Item("City") = IIf(City = 0, 0, City)
             ' IsDate decides what is stored. For example, "09:30" passes and is stored as
             ' given, while "abc" is stored as DBNull.
@@ -355,11 +355,11 @@ Public Class bCMSPickupPointMst
             rsTemp.Rows(0).Item("PickUpCash") = IIf(PickUpCash = 0, 0, PickUpCash)
             rsTemp.Rows(0).Item("PickUpClg") = IIf(PickUpClg = 0, 0, PickUpClg)
             rsTemp.Rows(0).Item("PickUpTrf") = IIf(PickUpTrf = 0, 0, PickUpTrf)
-            rsTemp.Rows(0).Item("ContactName") = IIf(ContactName = "", 0, ContactName)
-            rsTemp.Rows(0).Item("ContactPhone") = IIf(ContactPhone = "", 0, ContactPhone)
-            rsTemp.Rows(0).Item("ContactMobile") = IIf(ContactMobile = "", 0, ContactMobile)
-            rsTemp.Rows(0).Item("ContactEmail") = IIf(ContactEmail = "", 0, ContactEmail)
-            rsTemp.Rows(0).Item("ContactFax") = IIf(ContactFax = "", 0, ContactFax)
+            rsTemp.Rows(0).Item("ContactName") = IIf(ContactName = "", "", ContactName)
+            rsTemp.Rows(0).Item("ContactPhone") = IIf(ContactPhone = "", "", ContactPhone)
+            rsTemp.Rows(0).Item("ContactMobile") = IIf(ContactMobile = "", "", ContactMobile)
+            rsTemp.Rows(0).Item("ContactEmail") = IIf(ContactEmail = "", "", ContactEmail)
+            rsTemp.Rows(0).Item("ContactFax") = IIf(ContactFax = "", "", ContactFax)
             rsTemp.Rows(0).Item("Operator") = IIf(OperatorId = 0, 0, OperatorId)
             rsTemp.Rows(0).Item("Supervisor") = IIf(Supervisor = 0, 0, Supervisor)
             rsTemp.Rows(0).Item("EntryNode") = IIf(EntryNode = 0, 0, EntryNode)
@@ -541,14 +541,14 @@ Public Class bCMSPickupPointMst
                     Call mObj.AddChanges(0, UpdateRNo, strTableName, "FromTime", _
                                     IIf(IsDBNull(.Rows(0).Item("FromTime")) = True, CStr(""), .Rows(0).Item("FromTime")), _
                                     "Old Residence FromTime:" & IIf(IsDBNull(.Rows(0).Item("FromTime")), CStr(""), .Rows(0).Item("FromTime")), _
-                                    CStr(FromTime), "New Residence FromTime:" & FromTime, Code, 0, WorkingDate, 0, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                                    CStr(FromTime), "New Residence FromTime:" & FromTime, Code, 0, WorkingDate, mvarCorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0).Item("ToTime")), Nothing, .Rows(0).Item("ToTime")) <> ToTime Then
                     Call mObj.AddChanges(0, UpdateRNo, strTableName, "ToTime", _
                                     IIf(IsDBNull(.Rows(0).Item("ToTime")) = True, CStr(""), .Rows(0).Item("ToTime")), _
                                     "Old Residence ToTime:" & IIf(IsDBNull(.Rows(0).Item("ToTime")), CStr(""), .Rows(0).Item("ToTime")), _
-                                    CStr(ToTime), "New Residence ToTime:" & ToTime, Code, 0, WorkingDate, 0, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                                    CStr(ToTime), "New Residence ToTime:" & ToTime, Code, 0, WorkingDate, mvarCorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0).Item("PickUpCash")), 0, .Rows(0).Item("PickUpCash")) <> PickUpCash Then
@@ -579,14 +579,14 @@ Public Class bCMSPickupPointMst
                                     CStr(ContactName), "New Residence ContactName:" & ContactName, Code, 0, WorkingDate, mvarCorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
-                If IIf(IsDBNull(.Rows(0).Item("ContactPhone")), 0, .Rows(0).Item("ContactPhone")) <> ContactPhone Then
+                If IIf(IsDBNull(.Rows(0).Item("ContactPhone")), "", .Rows(0).Item("ContactPhone")) <> ContactPhone Then
                     Call mObj.AddChanges(0, UpdateRNo, strTableName, "ContactPhone", _
                                     IIf(IsDBNull(.Rows(0).Item("ContactPhone")) = True, CStr(""), .Rows(0).Item("ContactPhone")), _
                                     "Old Residence ContactPhone:" & IIf(IsDBNull(.Rows(0).Item("ContactPhone")), CStr(""), .Rows(0).Item("ContactPhone")), _
                                     CStr(ContactPhone), "New Residence ContactPhone:" & ContactPhone, Code, 0, WorkingDate, mvarCorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
-                If IIf(IsDBNull(.Rows(0).Item("ContactMobile")), 0, .Rows(0).Item("ContactMobile")) <> ContactMobile Then
+                If IIf(IsDBNull(.Rows(0).Item("ContactMobile")), "", .Rows(0).Item("ContactMobile")) <> ContactMobile Then
                     Call mObj.AddChanges(0, UpdateRNo, strTableName, "ContactMobile", _
                                     IIf(IsDBNull(.Rows(0).Item("ContactMobile")) = True, CStr(""), .Rows(0).Item("ContactMobile")), _
                                     "Old Residence ContactMobile:" & IIf(IsDBNull(.Rows(0).Item("ContactMobile")), CStr(""), .Rows(0).Item("ContactMobile")), _
@@ -643,7 +643,7 @@ Public Class bCMSPickupPointMst
                 rsMain.Rows(0).Item("Supervisor") = pSpr
                 If rsMain.Rows(0).Item("CorrectionOpr") <> 0 Then
                     rsMain.Rows(0).Item("CorrectionSpr") = pSpr
-                    If rsMain.Rows(0).Item("CorrectionSpr") = OperatorId Then
+                    If rsMain.Rows(0).Item("CorrectionSpr") = CorrectionOpr Then
                         strError = "Correction Operator and Authoriser can not be same|"
                         ' The function returns False with strError set and nothing is saved.
                         ' rsMain keeps the changed Supervisor and CorrectionSpr until the next
