@@ -1055,7 +1055,7 @@ Public Function GetIntDaysRateAmount(ByVal CPCSAuto As Integer, ByVal ReceiveDat
         End If
         ' If no band matches, outIntRate keeps the value the caller passed in. A rate of zero,
         ' whether matched or passed in, ends with False.
-        If outIntRate = Nothing Then ErrorStr = "CPCS Parameters not set" : Return False
+        If outIntRate = Nothing Then outError = "CPCS Parameters not set" : Return False
 
         ' Simple interest with Rate as an annual percentage over a 365-day year. For example,
         ' 100000 at 12 for 30 days is 100000 × 12 × 30 / 36500 = 986.30.
