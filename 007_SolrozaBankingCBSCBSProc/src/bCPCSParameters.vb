@@ -380,10 +380,10 @@ Public Class bCPCSParameters : Inherits BusinessCommon
             If IsNothing(rsMain) Then rsMain = New DataTable
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' This reloads rsMain through the data layer so the new row has the table's
-                ' columns. The False result, and the ErrorStr set on a miss, are ignored here.
-                GetRecord(0, "")
-                ' FillRs writes only Rows(0). The added row gets the property values only when the
-                ' reloaded table has no rows.
+                ' columns. The properties are left as set and any loaded rows are dropped.
+                rsMain = objData.GetRecord(0, "")
+                rsMain.Clear()
+                ' FillRs writes only Rows(0), which is the added row.
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             ' In update mode the key columns are overwritten too. Changing AcType or CurrencyCode
