@@ -395,6 +395,9 @@ Public Class bCTSDetails
                 mvarExportDate = IIf(IsDBNull(.Rows(0)("ExportDate")), Nothing, .Rows(0)("ExportDate"))
                 mvarExportBy = IIf(IsDBNull(.Rows(0)("ExportBy")), "", .Rows(0)("ExportBy"))
                 mvarStatus = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
+                mvarArchived = IIf(IsDBNull(.Rows(0)("Archived")), 0, .Rows(0)("Archived"))
+                mvarArchivedOn = IIf(IsDBNull(.Rows(0)("ArchivedOn")), Nothing, .Rows(0)("ArchivedOn"))
+                mvarArchiveLabel = IIf(IsDBNull(.Rows(0)("ArchiveLabel")), "", .Rows(0)("ArchiveLabel"))
                 mvarPayeeAcNo = IIf(IsDBNull(.Rows(0)("PayeeAcNo")), 0, .Rows(0)("PayeeAcNo"))
                 mvarCurrencyAmount = IIf(IsDBNull(.Rows(0)("CurrencyAmount")), 0, .Rows(0)("CurrencyAmount"))
                 mvarCurrencyRate = IIf(IsDBNull(.Rows(0)("CurrencyRate")), 0, .Rows(0)("CurrencyRate"))
@@ -470,12 +473,11 @@ Public Class bCTSDetails
                 .Rows(0)("ExportBy") = IIf(mvarExportBy = "", System.DBNull.Value, mvarExportBy)
                 .Rows(0)("Status") = IIf(mvarStatus = 0, System.DBNull.Value, mvarStatus)
                 .Rows(0)("PayeeAcNo") = IIf(mvarPayeeAcNo = 0, System.DBNull.Value, mvarPayeeAcNo)
-                ' The three archive columns are always written as null on every save. The
-                ' Archived, ArchivedOn and ArchiveLabel properties are never loaded by
-                ' FillProperties and never saved from here.
-                .Rows(0)("Archived") = System.DBNull.Value
-                .Rows(0)("ArchivedOn") = System.DBNull.Value
-                .Rows(0)("ArchiveLabel") = System.DBNull.Value
+                ' The three archive columns are saved from the Archived, ArchivedOn and
+                ' ArchiveLabel properties, which FillProperties loads.
+                .Rows(0)("Archived") = IIf(mvarArchived = 0, System.DBNull.Value, mvarArchived)
+                .Rows(0)("ArchivedOn") = IIf(IsDate(mvarArchivedOn), mvarArchivedOn, System.DBNull.Value)
+                .Rows(0)("ArchiveLabel") = IIf(mvarArchiveLabel = "", System.DBNull.Value, mvarArchiveLabel)
                 .Rows(0)("CurrencyAmount") = IIf(mvarCurrencyAmount = 0, System.DBNull.Value, mvarCurrencyAmount)
                 .Rows(0)("CurrencyRate") = IIf(mvarCurrencyRate = 0, System.DBNull.Value, mvarCurrencyRate)
                 .Rows(0)("CurrencyCode") = IIf(mvarCurrencyCode = "", System.DBNull.Value, mvarCurrencyCode)
