@@ -385,6 +385,7 @@ Partial Public Class bCallerWorkDetail
                 ' is row 0, which FillRs writes, only when id 0 returns no row. When it finds
                 ' none, this call also sets message to "Record Not Found".
                 GetRecord(0)
+                message = ""
                 Dim dtrow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dtrow)
             End If
