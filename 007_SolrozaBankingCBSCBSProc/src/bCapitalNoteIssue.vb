@@ -271,6 +271,12 @@ Public Class bCapitalNoteIssue
                 ObjHistory.AddChanges(9999, mAuto, "CapitalNoteIssue", "EndDate", CStr(mEndDate), "Old EndDate: " & mEndDate, CStr(EndDate), "New EndDate: " & EndDate, 0, 0, mWorkingDate, OperatorId, OperatorId, 1, CShort(NodeId), DBNull.Value, mAutoBid, 0, 0, Nothing)
             End If
 
+            If CDec(mIssueAmount) = IssueAmount Then
+            Else
+                mIscahnged = True
+                ObjHistory.AddChanges(9999, mAuto, "CapitalNoteIssue", "IssueAmount", CStr(mIssueAmount), "Old IssueAmount: " & CStr(mIssueAmount), CStr(IssueAmount), "New IssueAmount: " & CStr(IssueAmount), 0, 0, mWorkingDate, OperatorId, OperatorId, 1, CShort(NodeId), DBNull.Value, mAutoBid, 0, 0, Nothing)
+            End If
+
             If mRemarks = Remarks Then
             Else
                 mIscahnged = True
@@ -622,6 +628,7 @@ Public Class bCapitalNoteIssue
                 EnumDataUpdate = DataUpdateEnum.Insert
                 If ObjDailyTrans.InsertUpdateRecord(EnumDataUpdate) = False Then
                     ErrorStr &= ObjDailyTrans.ErrorStr & "|"
+                    Continue For
                 End If
                 ' The debit's scroll and batch numbers are carried onto the deposit credit at the
                 ' ScrollID and TDBatchNumber lines below. They must be read before ObjDailyTrans
