@@ -382,7 +382,7 @@ Public Class bCardTrnDetailFile
             mvarAutoNo = CInt(dr.Item("AutoNo"))
             mvarHeaderAutoNo = CInt(dr.Item("HeaderAutoNo"))
             If dr.IsNull("ClientBranch") Then
-                mvarClientBranch = 0
+                mvarClientBranch = Nothing
             Else
                 mvarClientBranch = CStr(dr.Item("ClientBranch"))
             End If
@@ -546,7 +546,7 @@ Public Class bCardTrnDetailFile
             ' AutoNo is never copied into the row, so setting the AutoNo property does not change
             ' which record an update writes. The row loaded by GetRecord decides that.
             dr.Item("HeaderAutoNo") = CInt(mvarHeaderAutoNo)
-            dr.Item("ClientBranch") = mvarClientBranch
+            dr.Item("ClientBranch") = IIf(IsNothing(mvarClientBranch), DBNull.Value, mvarClientBranch)
             ' From here to AuthoNode, numbers are written as they are. A column that was null and
             ' loaded as 0 is therefore saved as 0.
             dr.Item("CounterBankAccount") = CLng(mvarCounterBankAccount)
