@@ -207,9 +207,8 @@ Public Class bCashDepoScrollMst
                 Me.DailyAuto = CInt(IIf(IsDBNull(.Rows(0).Item("DailyAuto")), 0, .Rows(0).Item("DailyAuto")))
                 Me.CashierAuto = CInt(IIf(IsDBNull(.Rows(0).Item("CashierAuto")), 0, .Rows(0).Item("CashierAuto")))
                 Me.AcNo = CLng(IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo")))
-                ' A null currency code becomes the string "0" (CStr of the fallback 0), not an
-                ' empty string.
-                Me.CurrencyCode = CStr(IIf(IsDBNull(.Rows(0).Item("CurrencyCode")), 0, .Rows(0).Item("CurrencyCode")))
+                ' A null currency code becomes an empty string.
+                Me.CurrencyCode = CStr(IIf(IsDBNull(.Rows(0).Item("CurrencyCode")), "", .Rows(0).Item("CurrencyCode")))
                 Me.Amount = CDec(IIf(IsDBNull(.Rows(0).Item("Amount")), 0, .Rows(0).Item("Amount")))
                 Me.EntryOpr = CInt(IIf(IsDBNull(.Rows(0).Item("EntryOpr")), 0, .Rows(0).Item("EntryOpr")))
                 Me.EntryNode = CInt(IIf(IsDBNull(.Rows(0).Item("EntryNode")), 0, .Rows(0).Item("EntryNode")))
@@ -236,7 +235,7 @@ Public Class bCashDepoScrollMst
             With rsMain
                 ' Unlike the card header file class, no value is turned back into DBNull. Zeros
                 ' and strings are saved as they are, so a null read by FillProperties is saved as
-                ' 0, "0" or an empty string. Row 0 must exist.
+                ' 0 or an empty string. Row 0 must exist.
                 .Rows(0).Item("Auto") = Me.Auto
                 .Rows(0).Item("ScrollNo") = Me.ScrollNo
                 .Rows(0).Item("BranchCode") = Me.BranchCode
