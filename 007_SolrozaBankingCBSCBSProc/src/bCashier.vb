@@ -1115,9 +1115,9 @@ Public Class bCashier
         Dim objDCurrency As New dCurrency
         Dim rs As New DataTable
         Try
-            ' The starting code is read for the branch held in BranchCode at call time;
-            ' pBranchCode is assigned only inside the loop.
-            HeadCashierCode = objDCashier.GetInitHeadCashierCode(mvarBranchCode)
+            ' The starting code is read for the branch passed in pBranchCode; BranchCode is
+            ' assigned only inside the loop.
+            HeadCashierCode = objDCashier.GetInitHeadCashierCode(pBranchCode)
 
             poutFstCashierCode = HeadCashierCode
 
@@ -1202,6 +1202,7 @@ Public Class bCashier
                     isValidOtherCurrencyDeposit = False
                     Exit Function
                 End If
+                isValidOtherCurrencyDeposit = True
             End If
             Exit Function
         Catch ex As Exception
