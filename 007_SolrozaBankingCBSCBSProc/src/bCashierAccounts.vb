@@ -404,6 +404,9 @@ Public Class bCashierAccounts
                     ' follows whenever the reversal completes.
                     If ReverseOldUserValues(lBatchID, BranchCode, Auto, LSupervisor) Then
                         objDctrlbth.UpdateCorrectionBatch(lBatchID, BranchCode, LSupervisor, "", False)
+                        FillProperties()
+                        EntrySupervisor = LSupervisor
+                        Status = MakerCheckerEnum.Rejected
                     End If
                 Else
                     Status = MakerCheckerEnum.Rejected
@@ -435,7 +438,7 @@ Public Class bCashierAccounts
                 For nRS = 0 To oRs.Rows.Count - 1
                     For FL = 0 To rsMain.Columns.Count - 1
                         If FL = oRs.Rows(nRS).Item("FieldCode") Then
-                            rsMain.Rows(nRS).Item(FL) = oRs.Rows(nRS).Item("OldValue")
+                            rsMain.Rows(0).Item(FL) = oRs.Rows(nRS).Item("OldValue")
                         End If
                     Next
                 Next
@@ -457,16 +460,9 @@ Public Class bCashierAccounts
             Try
                 objDCashierAccounts = New dCashierAccounts
                 oRs = New DataTable
-                ' The next batch number is the current maximum plus one, so a maximum of 41 gives
-                ' 42. It is 1 when ChangeHistory has no batch yet.
-                oRs = objDCashierAccounts.OpenDataTable("Select Max(Batchid) From Changehistory ", oRs, "Changehistory", True)
-                If oRs.Rows.Count > 0 Then
-                    If Not IsDBNull(oRs.Rows(0).Item(0)) Then
-                        lBatchID = oRs.Rows(0).Item(0) + 1
-                    Else
-                        lBatchID = 1
-                    End If
-                End If
+                ' The next batch number is drawn from the correction batch running number, the
+                ' same source used by the change log.
+                lBatchID = GetCorrectionBatchID()
 
                 ' The two statements differ only in string concatenation: Oracle uses ||, the
                 ' other database types use +.
