@@ -293,7 +293,7 @@ Partial Public Class bCashierTransactions
                                 End With
 
                                 blnDone = objDCashier.InsertUpdateRecord(rsMain)
-                                blnDone = True
+                                If Not blnDone Then ErrorStr = "Error While Generating Entries, Please Do It Again.|"
                             End If
                         End With
                     Else
@@ -598,7 +598,7 @@ Partial Public Class bCashierTransactions
                             objDCashierServer.UpdateAutoirseForTellertoTellerTrf(Me.Auto, Me.Amount, Me.TrnDate, Me.BranchCode, Me.CashierID)
                         End If
                     Catch ex As Exception
-
+                        Throw
                     End Try
                 ElseIf (GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORRETOR_Bank OrElse
                          GetBankNature() = iCBSEnums.EnumClass.BankNatureEnum.LORVIRA_Bank OrElse
@@ -631,7 +631,10 @@ Partial Public Class bCashierTransactions
                     ' The whole transfer batch is passed or rejected by this record's scroll id,
                     ' using the supervisor and node supplied by the caller.
                     TellerToTellerAck = objDly.PassTransferBatch(OptionForAutho, Me.ScrollID, Me.BranchCode, Nothing)
-                    If Not TellerToTellerAck Then ErrorStr = .ErrorStr
+                    If Not TellerToTellerAck Then
+                        ErrorStr = objDly.ErrorStr
+                        Return False
+                    End If
                 End With
 
                 ' On pass, the cashier record is re-read into a separate instance and updated as a
@@ -659,9 +662,8 @@ Partial Public Class bCashierTransactions
                         End If
                     End If
                 End If
-                ' This assignment replaces the result of PassTransferBatch. Callers get True
-                ' whenever the cashier record was found and nothing threw, so a failed batch shows
-                ' only through ErrorStr.
+                ' PassTransferBatch has succeeded by this point. Callers get True whenever the
+                ' cashier record was found, the batch passed and nothing threw.
                 TellerToTellerAck = True
             End If
         Catch ex As Exception
