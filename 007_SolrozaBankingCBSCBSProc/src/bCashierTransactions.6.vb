@@ -49,8 +49,8 @@ Partial Public Class bCashierTransactions
             Dim bLS As bLoanSubsidyTrn
             Dim bTCC As bTrnCurrencyConversion
 
-            ' When no cashier record matches, every block below is skipped. Control then falls
-            ' through to RejectTrn, so the method returns True.
+            ' When no cashier record matches, every block below is skipped and the method
+            ' returns False.
             If GetRecord(lngCashierAuto, vTrnDate, iBranchId) Then
 
                 ' An authorised record stops the reject only for options 5 and 8. Other options go
@@ -337,6 +337,11 @@ Partial Public Class bCashierTransactions
                             .AuthorisationNode = iAuthoNode
 
                             CalledStatus = .RejectTrn(iBranchId, lngAuto, EnumClass.DeleteSourceEnum.DailyTrnReject, EnumClass.AuthoIDEnum._NA)
+                            If CalledStatus = False Then
+                                Reject = False
+                                ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0164")
+                                GoTo RejectNoConfirm
+                            End If
 
                         End With
 
@@ -402,7 +407,7 @@ Partial Public Class bCashierTransactions
                                 ' not by the single daily auto.
                                 CalledStatus = MobjTrn.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, Me.ScrollID, Me.BranchCode)
                                 If CalledStatus = False Then
-                                    ErrorStr = .ErrorStr
+                                    ErrorStr = MobjTrn.ErrorStr
                                     GoTo RejectNoConfirm
                                 End If
 
@@ -413,7 +418,7 @@ Partial Public Class bCashierTransactions
                                     MobjTrn.AuthorisationNode = iAuthoNode
                                     CalledStatus = MobjTrn.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Reject, Me.ScrollID, Me.BranchCode)
                                     If CalledStatus = False Then
-                                        ErrorStr = .ErrorStr
+                                        ErrorStr = MobjTrn.ErrorStr
                                         GoTo RejectNoConfirm
                                     End If
                                 End If
@@ -425,11 +430,13 @@ Partial Public Class bCashierTransactions
 
                 End If
 
+            Else
+                GoTo RejectNoConfirm
             End If
 
 
 
-' Both success and the no-record case reach this label by falling through.
+' Success reaches this label by falling through.
 RejectTrn:
 
             Reject = True
