@@ -84,7 +84,7 @@ Partial Public Class bCashierTransactions
             End With
 
             If Me.mvarC10000 <> mvarC10000 Then
-                ErrorStr = ErrorStr & "Denomination 10000 Differs By " & Math.Abs(Me.mvarC10000 - mvarC10000) & " Numbers||"
+                ErrorStr = ErrorStr & "Denomination 10000 Differs By " & Math.Abs(Me.mvarC10000 - mvarC10000) & " Numbers|"
             End If
             If Me.mvarC5000 <> mvarC5000 Then
                 ErrorStr = ErrorStr & "Denomination 5000 Differs By " & Math.Abs(Me.mvarC5000 - mvarC5000) & " Numbers|"
@@ -349,6 +349,7 @@ Partial Public Class bCashierTransactions
             Throw LANVOVEXError(ex, "DeleteCashierTrn", gModuleName)
         Finally
             ' Finally also runs on the Exit Function path.
+            mvarOptionID = lngOptionID
             objCashierTran = Nothing
         End Try
     End Function
