@@ -187,6 +187,7 @@ Partial Public Class bChargeCalc
                         ' negative figure queues the whole charge as pending.
                         lUpToBalAmt = GetAccountBalance(drMain.Item("AcNo"))
                         lUpToBalAmt = lUpToBalAmt - mvarUpToBalanceAmt
+                        lAmtSchd = drMain.Item("FinalApplChg")
                         If lUpToBalAmt < 0 Then
                             Call AddRecToPendingCharges(vPLAcBrCode, drMain)
                         Else
@@ -378,10 +379,10 @@ Partial Public Class bChargeCalc
                             pBatchId = .TDBatchNumber
                             pDailyAuto = .TrnAuto
                         Else
-                            ' Handlers receive ErrorStr as it stood before this voucher's error
-                            ' text is appended.
-                            RaiseEvent ErrorProcess(ErrorStr)
+                            ' Handlers receive ErrorStr after this voucher's error text is
+                            ' appended.
                             ErrorStr = ErrorStr & .ErrorStr
+                            RaiseEvent ErrorProcess(ErrorStr)
                             Exit Function
                         End If
                         sSaveDailyTrn = True
