@@ -160,7 +160,7 @@ Partial Public Class bChargeCalc
             If lCharges.GetRecord(pChargesNo) = False Then
                 Exit Function
             Else
-                If lCharges.IsApplicable = 0 Then
+                If IsDBNull(lCharges.IsApplicable) = False AndAlso lCharges.IsApplicable = 0 Then
                     ' Unlike the missing-pattern case, no ErrorProcess event is raised here. The
                     ' message, ending in "|", is only left in ErrorStr.
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0208") & "|"
@@ -205,7 +205,7 @@ Partial Public Class bChargeCalc
             ' Falls back when the group code picked no account field (still 0, which compares
             ' equal to "0" here) or the account field is blank, null or "0". The caller's
             ' pSubPatNo is used first, then the default "001".
-            If IsDBNull(lSubPatNo) = True Or Trim(CStr(lSubPatNo)) = "" Or lSubPatNo = "0" Then
+            If IsDBNull(lSubPatNo) = True OrElse Trim(CStr(lSubPatNo)) = "" OrElse lSubPatNo = "0" Then
                 If Trim(pSubPatNo) = "" Then
                     lSubPatNo = vcDefMstSubPatNo
                 Else
@@ -375,7 +375,7 @@ Partial Public Class bChargeCalc
                 Exit Function
             Else
                 ' A null IsApplicable counts as applicable here.
-                If IsDBNull(lCharges.IsApplicable) = False And lCharges.IsApplicable = 0 Then
+                If IsDBNull(lCharges.IsApplicable) = False AndAlso lCharges.IsApplicable = 0 Then
                     ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0208") & "|"
                     GetFunTypeForGivenPatnSubPat = ChgCalFunction.NotConfigured
                     Exit Function
