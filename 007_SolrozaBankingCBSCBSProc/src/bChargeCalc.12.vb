@@ -141,11 +141,10 @@ Partial Public Class bChargeCalc
                     ' The per-unit charge uses all block units, with no free units taken off.
                     ' A block or percentage result below replaces this amount.
                     If lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge") > 0 Then
-                        lintUnConsumedUnits = lintBlockUnits
                         If pNoofBook <> 0 Then
-                            GetRunTimeChgForPatternSubPattern = pNoofBook * lintUnConsumedUnits * IIf(IsDBNull(lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge")), 0, lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge"))
+                            GetRunTimeChgForPatternSubPattern = pNoofBook * lintBlockUnits * IIf(IsDBNull(lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge")), 0, lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge"))
                         Else
-                            GetRunTimeChgForPatternSubPattern = lintUnConsumedUnits * IIf(IsDBNull(lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge")), 0, lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge"))
+                            GetRunTimeChgForPatternSubPattern = lintBlockUnits * IIf(IsDBNull(lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge")), 0, lsrGetAcNoBrGradeAcTypeChg("PerUnitCharge"))
                         End If
                     End If
                     ' With pGetFixednFlatOnly the limits are still worked out when no units
