@@ -72,7 +72,7 @@ Partial Public Class bChargeCalc
                 lPattern = lrsPatPat.Rows(0)("PatternNo")
                 ' Set before any calculation, so the caller gets the income account even when the
                 ' charge comes back as 0.
-                pPLAcno = lrsPatPat.Rows(0)("PLAcNo")
+                pPLAcno = If(IsDBNull(lrsPatPat.Rows(0)("PLAcNo")), 0, lrsPatPat.Rows(0)("PLAcNo"))
                 ''************************
                 lrsPatSubPatComp = lobjChargeCalc.GetPatSubPatSlabs(lPattern, pSubPatNo)
                 lrsPatSubPatType = lobjChargeCalc.GetPatSubPatTypeRule(lPattern, pSubPatNo, lBaseType, ldblAmtTypeSlabs, _
@@ -85,7 +85,7 @@ Partial Public Class bChargeCalc
                 lTranDate = CDate(pTrnDate)
                 ' Under periodical calculation, a frequency that is null or 1 gives 0 and adds no
                 ' output row.
-                If (IsDBNull(lrsPatPat.Rows(0)("Frequency")) = True Or lrsPatPat.Rows(0)("Frequency") = 1) And IsCalForPeriodical = 1 Then
+                If (IsDBNull(lrsPatPat.Rows(0)("Frequency")) = True OrElse lrsPatPat.Rows(0)("Frequency") = 1) And IsCalForPeriodical = 1 Then
                     TrnChgForAmtTypeOnly = 0
                 Else
                     lForPeriod = CDate(lToPeriod)
