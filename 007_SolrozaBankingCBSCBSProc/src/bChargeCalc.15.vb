@@ -68,6 +68,7 @@ Partial Public Class bChargeCalc
                 dtSlabs = obj.GetPatSubPatSlabs(vPatternNo, pSubPatNo)
                 ' Only the first type-rule row is read, so ApplyAmtType and BaseType must be
                 ' non-null there or CShort throws and the error is wrapped by LANVOVEXError.
+                sSubPatNo = pSubPatNo & ""
                 dtTypeRule = obj.GetPatSubPatTypeRule(vPatternNo, sSubPatNo, vCalcBasis, vRate, vRuleVal1, vRuleVal2)
                 vApplyAmtType = CShort(dtTypeRule.Rows(0)("ApplyAmtType"))
                 vBaseType = CShort(dtTypeRule.Rows(0)("BaseType"))
