@@ -175,6 +175,7 @@ Partial Public Class bChargeCalc
 			ElseIf PTDTable.Rows.Count = 0 Then
 			ElseIf IsDBNull(PTDTable.Rows(0).Item("Exempted")) = False AndAlso PTDTable.Rows(0).Item("Exempted") = 1 Then
 				GetRunTimeCommForDailyDep = 0
+				Exit Function
 			End If
 
 			PSDTable = objChg.GetPatSubPatSlabs(lPatternNo, pSubPatternNo)
@@ -249,6 +250,7 @@ Partial Public Class bChargeCalc
 					Dim lRowNo As Short
 					For Each Row_Renamed In PSDTable.Rows
 						lRowNo = lRowNo + 1
+						lTotCommAmt = 0
 
 						' Each slab is charged only on the part of the value that falls inside it.
 						' With slabs 1-100 and 101-500, a value of 250 gives blocks of 100 and
@@ -257,6 +259,9 @@ Partial Public Class bChargeCalc
 							lBlockValue = Row_Renamed.Item("SlabTo") - Row_Renamed.Item("SlabFrom") + 1
 						Else
 							lBlockValue = lSlabValue - Row_Renamed.Item("SlabFrom") + 1
+						End If
+						If lBlockValue < 0 Then
+							lBlockValue = 0
 						End If
 
 						If Row_Renamed.Item("BlockNo") > 0 Then
