@@ -86,8 +86,8 @@ Partial Public Class bChargeCalc
                                                     If (HttpContext.Current IsNot Nothing) Then
                                                         If (HttpContext.Current.Request IsNot Nothing) Then
                                                             If HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 Or HttpContext.Current.Request("IsDel") > 0 Then
-                                                                NewSTax = pInOutComm_Chg * NewPercentage / 100
-                                                                NewSTax = (pInOutComm_Chg - NewSTax) * NewPercentage / 100
+                                                                NewSTax = pInOutComm_Chg * 100 / (100 + NewPercentage)
+                                                                NewSTax = NewSTax * NewPercentage / 100
                                                             Else
                                                                 NewSTax = pInOutComm_Chg * NewPercentage / 100
                                                             End If
