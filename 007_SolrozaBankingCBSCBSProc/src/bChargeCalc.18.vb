@@ -44,7 +44,7 @@ Partial Public Class bChargeCalc
             End If
             lccTaxAbleAmt = 0
             ' The result starts at 0, so every early exit (no sub-pattern, status 2, no matching
-            ' slab, zero percentage, no add-ons) returns no tax.
+            ' slab, zero percentage) returns no tax.
             GetServiceTaxApplicableAUCB = 0
             pOutSTaxVoucherInfo = ""
             lbChargesSubPatternSTaxMst = New bChargesSubPatternSTaxMst
@@ -141,16 +141,15 @@ Partial Public Class bChargeCalc
                                     lVoucherLog = pChargesNo & "^" & pChargesNo & "^" & pChargesNo & "^¥^0^" & pRetPLAcno
                                     lbSTaxAddOns = New dSTaxAddOns
                                     lrsSTaxAddOns = lbSTaxAddOns.GetListByTax_PatternCode(lSTaxCode, lSTaxPatCode)
-                                    ' With no add-on rows the result is 0 and pOutSTaxVoucherInfo
-                                    ' stays empty; the breakup still gets the method and charge
-                                    ' lines.
-                                    If lrsSTaxAddOns.Rows.Count = 0 Then Exit Function
+                                    ' With no add-on rows the whole tax stays on the tax head and
+                                    ' no add-on segments are written.
+                                    If lrsSTaxAddOns.Rows.Count = 0 Then lVoucherLogAddOns = ""
                                     For Each objAddOnRow As Data.DataRow In lrsSTaxAddOns.Rows
                                         lAddOnTaxAmount = 0
                                         lAddOnTaxPercentage = IIf(IsDBNull(objAddOnRow("Rate")), 0, objAddOnRow("Rate"))
                                         ' lTaxPercentage holds the add-on's exemption, not a rate.
                                         lTaxPercentage = IIf(IsDBNull(objAddOnRow("Exemption")), 0, objAddOnRow("Exemption"))
-                                        If lAddOnTaxPercentage > 0 Then
+                                        If lAddOnTaxPercentage > 0 AndAlso lPercentage > 0 Then
                                             ' Add-on share is taken out of the total tax in
                                             ' proportion to its rate, e.g. tax 10 at 10% with a 2%
                                             ' add-on gives 2.00.
