@@ -251,7 +251,7 @@ Partial Public Class bChargeCalc
                             If Val(mcol6(mJ)) > 0 Then
                                 If mChargeCalculated > Val(mcol6(mJ)) Then
                                     mFinalChargeCalculated = Val(mcol6(mJ))
-                                    bAccMast.Charges = (mChargeCalculated + mFinalChargeCalculated) + mLastBalChg
+                                    bAccMast.Charges = mFinalChargeCalculated + mLastBalChg
                                 End If
                             End If
 
@@ -279,7 +279,7 @@ Partial Public Class bChargeCalc
                                     rw("Fixed") = 0
                                     rw("CalculatedCharges") = mFinalChargeCalculated
                                     rw("MinCharges") = mcol3(mJ)
-                                    rw("MaxCharges") = mCol4(mJ)
+                                    rw("MaxCharges") = mCol5(mJ)
                                     rw("FinalApplChg") = mFinalChargeCalculated
                                     .Rows.Add(rw)
                                 End With
@@ -288,8 +288,8 @@ Partial Public Class bChargeCalc
                             ChargeCalculated = 1
 
                             ' Advances by one month, or by three when ChgFreq is not 0.
-                            ' DateAdd with "m" keeps the day of month and clamps it to the
-                            ' last day of a shorter month.
+                            ' Each later window starts on the first day of its month.
+                            mOpeningDate = DateSerial(Year(mOpeningDate), Month(mOpeningDate), 1)
                             If ChgFreq = 0 Then mOpeningDate = DateAdd("m", 1, mOpeningDate) Else mOpeningDate = DateAdd("m", 3, mOpeningDate)
                         Loop
                     End If
@@ -315,8 +315,10 @@ Partial Public Class bChargeCalc
             Dim [ctype] As String
             If Len(Trim(mActype)) = 1 Then
                 [ctype] = "00" & Trim(mActype)
-            ElseIf Len(mActype) = 2 Then
+            ElseIf Len(Trim(mActype)) = 2 Then
                 [ctype] = "0" & Trim(mActype)
+            Else
+                [ctype] = Trim(mActype)
             End If
             If (isFirst = True) Then
                 GetAccountNumberFromACType = Val(mBranchCode & Trim([ctype]) & "000001")
@@ -369,7 +371,7 @@ Partial Public Class bChargeCalc
                 Else
                     nrofdaysInMonth = objChargeCalc.FindAcEntriesInPeriod(pAcNo, pStartDt, pEndDt, False, "")
                 End If
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 If pIsForChgcalc = True Then
                     nrofdaysInMonth = objChargeCalc.FindAcEntriesInPeriod(pAcNo, pStartDt, pEndDt, True, mStrTmptable)
                 Else
@@ -432,7 +434,7 @@ Partial Public Class bChargeCalc
 
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso k <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(nrofdaysInMonth), pAmt, pRsSlab.Rows(k - 1)("Fixed"), pRsSlab.Rows(k - 1)("Flat"), FChGForAverageBalance, pRsSlab.Rows(k - 1)("PatternNo"), pRsSlab.Rows(k - 1)("SubPatternNo"), pRsSlab.Rows(k - 1)("Minimum"), pRsSlab.Rows(k - 1)("Maximum"))
                 With rsFinalOutPut
                     ' Updates the last row of rsFinalOutPut, so PrintList has to run before
