@@ -35,6 +35,7 @@ Partial Public Class bChargeCalc
 		
 		Dim msg As String
 		Dim tmpStr As String
+		Dim intRowsBefore As Integer
 		
 		Try
 			ChargeMstObj = New dChargesMaster
@@ -145,15 +146,14 @@ Partial Public Class bChargeCalc
 							mTotalMsg = "No. Of Records " & rsTable.Rows.IndexOf(rsAcDetRow).ToString & "\" & rsTable.Rows.Count
 							If StartChargeNo <> 9033 Then
 								' A periodical charge skips the check below. Otherwise, when
-								' IsCalForPeriodical is 1, control jumps to NextAcType. That
-								' leaves the remaining accounts and branches of this account type,
-								' the temp table drop and UpdateChgPaidDates.
+								' IsCalForPeriodical is 1, control leaves the account loop for this
+								' branch. The temp table is still dropped and the next branch follows.
 								If blnCalChgDate Then GoTo CalChegNow
-								If IsCalForPeriodical = 1 Then GoTo NextAcType
+								If IsCalForPeriodical = 1 Then Exit For
 							End If
 CalChegNow: 
 							vcSubPatNo = vcDefMstSubPatNo
-							If IsDBNull(rsCM.Item("GroupCode")) Or rsCM.Item("GroupCode") = 0 Then
+							If IsDBNull(rsCM.Item("GroupCode")) OrElse rsCM.Item("GroupCode") = 0 Then
 								vcSubPatNo = vcDefMstSubPatNo
 							ElseIf rsCM.Item("GroupCode") = 1 Then 
 								If Not IsDBNull(rsAcDetRow.Item("ClosingCharges")) Then vcSubPatNo = rsAcDetRow.Item("ClosingCharges")
@@ -206,6 +206,7 @@ CalChegNow:
 							End If
 							
 							RaiseEvent InfoMsg(rsAcDetRow.Item("Acno"))
+							intRowsBefore = If(rsFinalOutPut Is Nothing, 0, rsFinalOutPut.Rows.Count)
 							
 							If pForSingleAcNo = 0 Then
 								' YearlyFolio is passed only when the account query returned that
@@ -226,10 +227,10 @@ CalChegNow:
 							' rsFinalOutPut is never created in this method, so it must already
 							' exist when an account is reached.
 							If Not rsFinalOutPut.Columns.Contains("AcName") Then rsFinalOutPut.Columns.Add("AcName", GetType(System.String))
-							' This stamps the name onto the last output row. It relies on
-							' fCalculateChgForAcNo having just appended this account's row. With
-							' no rows, nothing is written.
-							If rsFinalOutPut.Rows.Count >= 1 Then rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
+							' This stamps the name onto the last output row, only when
+							' fCalculateChgForAcNo has just appended this account's row. With
+							' no new row, nothing is written.
+							If rsFinalOutPut.Rows.Count > intRowsBefore Then rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
 SkipThisCharge: 
 						Next 
 						If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
@@ -251,11 +252,11 @@ NextAcType:
 			RaiseEvent PrintData(tmpStr)
 			tmpStr = ""
 			msg = "Total Charges"
-			' The label is padded to end at column 79. The amount is right-aligned in 10 columns,
+			' The label is padded to end at column 79. The amount is right-aligned in at least 10 columns,
 			' so 1234.5 prints as three spaces and "1234.50".
 			tmpStr = Space(79 - Len(msg)) & Left(msg, 25) & " "
-			msg = Left(Format(mvarAcCloseTotalChg, "#####0.00"), 10)
-			tmpStr = tmpStr & Space(10 - Len(msg)) & Left(msg, 10) & " "
+			msg = Format(mvarAcCloseTotalChg, "#####0.00")
+			tmpStr = tmpStr & Space(Math.Max(0, 10 - Len(msg))) & msg & " "
 			RaiseEvent PrintData(tmpStr)
 			tmpStr = "----------------------------------------------------------------------------------------------------"
 			RaiseEvent PrintData(tmpStr)
