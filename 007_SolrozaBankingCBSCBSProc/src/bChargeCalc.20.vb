@@ -87,7 +87,7 @@ Partial Public Class bChargeCalc
             If mSlabCount > 0 Then
 
                 rSlab = rPatSubPat.Rows(mSlabCount - 1)
-                If Not IsDBNull(rSlab.Item("Flat")) And rSlab.Item("Flat") > 0 Then 'if type of charges is flat
+                If Not IsDBNull(rSlab.Item("Flat")) AndAlso rSlab.Item("Flat") > 0 Then 'if type of charges is flat
                     ' Nothing for an Integer is 0, so the per-book multiplier applies only when a
                     ' nonzero book count is passed. Example: Flat 50 and 3 books give 150.
                     If pNoofBook <> Nothing Then
@@ -123,7 +123,7 @@ Partial Public Class bChargeCalc
                     ' pGetFixednFlatOnly forces this step even when the calculated amount is zero
                     ' or negative, so Fixed and Minimum still apply.
                     If mCalcAmt > 0 Or pGetFixednFlatOnly Then 'If charges is fixed and flat
-                        If IsDBNull(rSlab.Item("Percentage")) Or rSlab.Item("Percentage") <= 0 Then
+                        If IsDBNull(rSlab.Item("Percentage")) OrElse rSlab.Item("Percentage") <= 0 Then
                             If rSlab.Item("BlockNo") > 0 Then
                                 mChgAmt = mCalcAmt * IIf(IsDBNull(rSlab.Item("BlockCharge")), 0, rSlab.Item("BlockCharge"))
                             End If
