@@ -34,7 +34,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             ' is used as the unit count. Any other value is taken directly as the unit count.
             If IsNothing(pChgBaseType) Then
                 mTotalUnit = FindNoOfChequeDeposit(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 mTotalUnit = FindNoOfChequeDeposit(pAcNo, pStartDt, pEndDt)
             Else
                 mTotalUnit = pChgBaseType
@@ -46,7 +46,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             ' periodical log row is written.
             If Not mApplicableSlab = -1 Then
                 'Apply flat charge if any
-                If Not IsDBNull(pRsSlab.Rows(0).Item("Flat")) And pRsSlab.Rows(0).Item("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(0).Item("Flat")) AndAlso pRsSlab.Rows(0).Item("Flat") > 0 Then
                     mCalcGName = pRsSlab.Rows(0).Item("Flat")
                 Else
                     If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
@@ -80,7 +80,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         'Calculate the charges on Block Charge on No Of Balnace in Cash Deposit Account
                         'and Percentage is not applicable
                         'i.e Charge Amt is calculated on block value
-                        If IsDBNull(pRsSlab.Rows(0).Item("Percentage")) Or pRsSlab.Rows(0).Item("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(0).Item("Percentage")) OrElse pRsSlab.Rows(0).Item("Percentage") <= 0 Then
                             If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
                                 mCalcGName = mBlockNo * (IIf(IsDBNull(pRsSlab.Rows(0).Item("BlockCharge")), 0, pRsSlab.Rows(0).Item("BlockCharge")))
                             End If
