@@ -146,7 +146,7 @@ Partial Public Class bChargeCalc
                                     mAddTaxRate = IIf((IsDBNull(drAddOn.Item("Rate"))), 0, drAddOn.Item("Rate"))
                                     mAddTaxExemption = IIf((IsDBNull(drAddOn.Item("Exemption"))), 0, drAddOn.Item("Exemption"))
 
-                                    If mAddTaxRate > 0 Then
+                                    If mAddTaxRate > 0 And mTaxRate > 0 Then
                                         '--- For Kerala (Round to two decimal points instead of using the Service tax rounding field)
                                         mTotalSTaxAmt = mTotalSTaxAmt + Math.Round((CSng(mTaxAmt) * mAddTaxRate / CSng(mTaxRate)), 2)
                                         mAddTaxAmt = Math.Round((CSng(mTaxAmt) * mAddTaxRate / CSng(mTaxRate)), 2)
@@ -169,7 +169,7 @@ Partial Public Class bChargeCalc
 
                                     End If
 
-                                    If mAddTaxExemption > 0 And mAddTaxRate > 0 Then
+                                    If mAddTaxExemption > 0 And mAddTaxRate > 0 And mTaxRate > 0 Then
                                         mTotalSTaxAmt = mTotalSTaxAmt - ((CSng(mTaxAmt) * mAddTaxRate / CSng(mTaxRate)) * mAddTaxExemption) / 100
                                         mAddTaxAmt = mAddTaxAmt - ((CSng(mTaxAmt) * mAddTaxRate / CSng(mTaxRate)) * mAddTaxExemption) / 100
                                     End If
@@ -265,7 +265,7 @@ ExitProc:
 
             mCalcOnAmt = 0
 
-            If Not IsDBNull(rowDscr("Flat")) And rowDscr("Flat") > 0 Then
+            If Not IsDBNull(rowDscr("Flat")) AndAlso rowDscr("Flat") > 0 Then
                 pCalcCharge = rowDscr("Flat")
             Else
                 ' With BlockNo set, the base is a count of blocks less the free blocks. Example:
@@ -282,14 +282,13 @@ ExitProc:
                 ' A per-unit charge is priced on the whole amount and ignores Free. A percentage
                 ' or block charge below replaces it.
                 If rowDscr("PerUnitCharge") > 0 Then
-                    mCalcOnAmt = pAmt
-                    pCalcCharge = mCalcOnAmt * IIf(IsDBNull(rowDscr("PerUnitCharge")), 0, rowDscr("PerUnitCharge"))
+                    pCalcCharge = pAmt * IIf(IsDBNull(rowDscr("PerUnitCharge")), 0, rowDscr("PerUnitCharge"))
                 End If
 
                 ' When Free covers the whole amount, the charge stays at what was set so far, and
                 ' neither Fixed nor the limits apply.
                 If mCalcOnAmt > 0 Then
-                    If IsDBNull(rowDscr("Percentage")) Or rowDscr("Percentage") <= 0 Then
+                    If IsDBNull(rowDscr("Percentage")) OrElse rowDscr("Percentage") <= 0 Then
                         If rowDscr("BlockNo") > 0 Then
                             pCalcCharge = mCalcOnAmt * IIf(IsDBNull(rowDscr("BlockCharge")), 0, rowDscr("BlockCharge"))
                         End If
@@ -309,7 +308,7 @@ ExitProc:
             End If
 
 ExitProc:
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rowDscr IsNot Nothing Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, mPeriodicAmt, pAmt, rowDscr("Fixed"), _
                     rowDscr("Flat"), pCalcCharge, rowDscr("PatternNo"), rowDscr("SubPatternNo"), _
                     rowDscr("Minimum"), rowDscr("Maximum"))
@@ -442,6 +441,6 @@ ExitProc:
     Public Function Ceil(ByVal x As Double, Optional ByVal Factor As Double = 1) As Double
         Dim Y As Double
         Y = Int(x * Factor)
-        Ceil = (Y + IIf(x = Y, 0, 1)) / Factor
+        Ceil = (Y + IIf(x * Factor = Y, 0, 1)) / Factor
     End Function
 End Class
