@@ -21,7 +21,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             If lSlabIndex <> -1 Then
                 ' Slab indexes from the finder are 1-based, so every row access subtracts one. A
                 ' result of -1 means no slab matched, and the charge stays zero.
-                If Not IsDBNull(pRsSlab.Rows(lSlabIndex - 1).Item("Flat")) And pRsSlab.Rows(lSlabIndex - 1).Item("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(lSlabIndex - 1).Item("Flat")) AndAlso pRsSlab.Rows(lSlabIndex - 1).Item("Flat") > 0 Then
                     mChg = pRsSlab.Rows(lSlabIndex - 1).Item("Flat")
                 Else
                     If pRsSlab.Rows(lSlabIndex - 1).Item("BlockNo") > 0 Then
@@ -72,19 +72,20 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
                 ' PrintList has just appended a row, so the slab details are written into the last
                 ' row of rsFinalOutPut.
+                Dim lRptRow As DataRow = pRsSlab.Rows(If(lSlabIndex = -1, 0, lSlabIndex - 1))
                 With rsFinalOutPut
                     mCnt = .Rows.Count - 1
-                    .Rows(mCnt).Item("EffFrom") = pRsSlab.Rows(0).Item("EffFrom")
-                    .Rows(mCnt).Item("EffTo") = pRsSlab.Rows(0).Item("EffTo")
-                    .Rows(mCnt).Item("SlabFrom") = pRsSlab.Rows(0).Item("SlabFrom")
-                    .Rows(mCnt).Item("SlabTo") = pRsSlab.Rows(0).Item("SlabTo")
-                    .Rows(mCnt).Item("FlatCharge") = pRsSlab.Rows(0).Item("Flat")
-                    .Rows(mCnt).Item("Fixed") = pRsSlab.Rows(0).Item("Fixed")
+                    .Rows(mCnt).Item("EffFrom") = lRptRow.Item("EffFrom")
+                    .Rows(mCnt).Item("EffTo") = lRptRow.Item("EffTo")
+                    .Rows(mCnt).Item("SlabFrom") = lRptRow.Item("SlabFrom")
+                    .Rows(mCnt).Item("SlabTo") = lRptRow.Item("SlabTo")
+                    .Rows(mCnt).Item("FlatCharge") = lRptRow.Item("Flat")
+                    .Rows(mCnt).Item("Fixed") = lRptRow.Item("Fixed")
                     ' The reported calculated charge leaves out the Fixed part, while FinalApplChg
                     ' includes it.
-                    .Rows(mCnt).Item("CalculatedCharges") = mChg - pRsSlab.Rows(0).Item("Fixed")
-                    .Rows(mCnt).Item("MinCharges") = pRsSlab.Rows(0).Item("Minimum")
-                    .Rows(mCnt).Item("MaxCharges") = pRsSlab.Rows(0).Item("Maximum")
+                    .Rows(mCnt).Item("CalculatedCharges") = mChg - lRptRow.Item("Fixed")
+                    .Rows(mCnt).Item("MinCharges") = lRptRow.Item("Minimum")
+                    .Rows(mCnt).Item("MaxCharges") = lRptRow.Item("Maximum")
                     .Rows(mCnt).Item("FinalApplChg") = mChg
                 End With
 
@@ -125,7 +126,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                 ' from the account. Any other value is used directly as the count.
                 If IsNothing(pChgBaseType) = True Then
                     lBaseType = GetNoOfMthsBelowMinAmt(pAcNo, mLoopSDt, mLoopEDt, lChkMinBal, pPerMonthChgReq, True)
-                ElseIf IsDBNull(pChgBaseType) = True Or pChgBaseType = 0 Then   'Changes For CBS 2.0
+                ElseIf IsDBNull(pChgBaseType) = True OrElse pChgBaseType = 0 Then   'Changes For CBS 2.0
                     lBaseType = GetNoOfMthsBelowMinAmt(pAcNo, mLoopSDt, mLoopEDt, lChkMinBal, pPerMonthChgReq, True)
                 Else
                     lBaseType = pChgBaseType
@@ -135,7 +136,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     ' Setting lSlabRow here gives the report step a row even when no month fell
                     ' below minimum.
                     lSlabRow = pRsSlab.Rows(0)
-                    If Not IsDBNull(lSlabRow.Item("Flat")) And lSlabRow.Item("Flat") > 0 Then
+                    If Not IsDBNull(lSlabRow.Item("Flat")) AndAlso lSlabRow.Item("Flat") > 0 Then
                         mTmpChg = lSlabRow.Item("Flat")
                     End If
                 Else
@@ -148,9 +149,12 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         mSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                     End If
                     ' Exit Try skips the remaining months and the report step.
-                    If mSlabNo = -1 Then Exit Try
+                    If mSlabNo = -1 Then
+                        mTmpChg = mChg
+                        Exit Try
+                    End If
                     lSlabRow = pRsSlab.Rows(mSlabNo - 1)
-                    If Not IsDBNull(lSlabRow.Item("Flat")) And lSlabRow.Item("Flat") > 0 Then
+                    If Not IsDBNull(lSlabRow.Item("Flat")) AndAlso lSlabRow.Item("Flat") > 0 Then
                         mTmpChg = lSlabRow.Item("Flat")
                     Else
                         If lSlabRow.Item("BlockNo") > 0 Then
@@ -164,12 +168,12 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         End If
                         ' A per-unit charge uses the full month count with no Free deduction. The
                         ' percentage or block charge below replaces this value when it applies.
-                        If lSlabRow.Item("PerUnitCharge") > 0 Then
+                        If Not IsDBNull(lSlabRow.Item("PerUnitCharge")) AndAlso lSlabRow.Item("PerUnitCharge") > 0 Then
                             mBaseAmt = lBaseType
                             mTmpChg = mBaseAmt * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")), 0, lSlabRow.Item("PerUnitCharge")) 'ADDED FOR EQT_NEW
                         End If
                         If mBaseAmt > 0 Then
-                            If IsDBNull(lSlabRow.Item("Percentage")) Or lSlabRow.Item("Percentage") <= 0 Then
+                            If IsDBNull(lSlabRow.Item("Percentage")) OrElse lSlabRow.Item("Percentage") <= 0 Then
                                 If lSlabRow.Item("BlockNo") > 0 Then
                                     mTmpChg = mBaseAmt * IIf(IsDBNull(lSlabRow.Item("BlockCharge")), 0, lSlabRow.Item("BlockCharge"))
                                 End If
@@ -204,6 +208,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             ' The returned value is the sum over all periods, not the last period's charge.
             mTmpChg = mChg
             If IsCalForPeriodical = 1 Then
+                If lSlabRow Is Nothing Then lSlabRow = pRsSlab.Rows(0)
                 PrintList(pAcNo, mvarAcName, mvarOpDt, lBaseType, pAmt, lSlabRow.Item("Fixed"), lSlabRow.Item("Flat"), mTmpChg,
                 lSlabRow.Item("PatternNo"), lSlabRow.Item("SubPatternNo"), lSlabRow.Item("Minimum"), lSlabRow.Item("Maximum"))
 
