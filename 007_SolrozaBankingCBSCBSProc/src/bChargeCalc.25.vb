@@ -39,7 +39,7 @@ Partial Public Class bChargeCalc
                 End If
 
                 If RowIndex <> -1 Then
-                    If Not IsDBNull(pRsSlab.Rows(0).Item("Flat")) And pRsSlab.Rows(0).Item("Flat") > 0 Then
+                    If Not IsDBNull(pRsSlab.Rows(0).Item("Flat")) AndAlso pRsSlab.Rows(0).Item("Flat") > 0 Then
                         ChargeAmt = CType(pRsSlab.Rows(0).Item("Flat"), Decimal)
                     Else
                         If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
@@ -60,7 +60,7 @@ Partial Public Class bChargeCalc
                         ' When nothing is left after Free, Fixed and the Minimum and Maximum
                         ' limits are not applied.
                         If ChargeableAmt > 0 Then
-                            If IsDBNull(pRsSlab.Rows(0).Item("Percentage")) Or pRsSlab.Rows(0).Item("Percentage") <= 0 Then
+                            If IsDBNull(pRsSlab.Rows(0).Item("Percentage")) OrElse pRsSlab.Rows(0).Item("Percentage") <= 0 Then
                                 If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
                                     ChargeAmt = ChargeableAmt * IIf(IsDBNull(pRsSlab.Rows(0).Item("BlockCharge")), 0, pRsSlab.Rows(0).Item("BlockCharge")) 'ChargeCalculationFor Slab
                                 End If
@@ -80,7 +80,7 @@ Partial Public Class bChargeCalc
                 End If
             End If
             If Me.IsCalForPeriodical = 1 Then
-                PrintList(pAcNo, Me.mvarAcName, Me.mvarOpDt, CInt(loanBalAmt), pAmt, CDec(pRsSlab.Rows(0).Item("Fixed")), CDec(pRsSlab.Rows(0).Item("Flat")), ChargeAmt, CStr(pRsSlab.Rows(0).Item("PatternNo")), CStr(pRsSlab.Rows(0).Item("SubPatternNo")), CDec(pRsSlab.Rows(0).Item("Minimum")), CDec(pRsSlab.Rows(0).Item("Maximum")))
+                PrintList(pAcNo, Me.mvarAcName, Me.mvarOpDt, CInt(loanBalAmt), pAmt, CDec(pRsSlab.Rows(0).Item("Fixed")), CDec(IIf(IsDBNull(pRsSlab.Rows(0).Item("Flat")), 0, pRsSlab.Rows(0).Item("Flat"))), ChargeAmt, CStr(pRsSlab.Rows(0).Item("PatternNo")), CStr(pRsSlab.Rows(0).Item("SubPatternNo")), CDec(pRsSlab.Rows(0).Item("Minimum")), CDec(pRsSlab.Rows(0).Item("Maximum")))
 
                 With rsFinalOutPut
                     NewRowsFinOutPutApplied = .NewRow
