@@ -279,7 +279,7 @@ Partial Public Class bChargeCalc
                     If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
 
                         If IBEntryAllowedForUser(objDaily.CurrencyCode, objDaily.BranchCode, Supervisor, pPassingLevel, BranchMaster.BranchGrade, objDaily.AcNo) = False Then
-                            objDaily.ErrorStr = objDaily.ErrorStr + "Inter Branch Transactions Not Allowed For Login User"
+                            objDaily.ErrorStr = objDaily.ErrorStr + "Inter Branch Transactions Not Allowed For Login User" & "|"
                             Return False
                         End If
                     End If
@@ -325,7 +325,10 @@ Partial Public Class bChargeCalc
 
                     'Check whether interbranch account exists or not
 
+                    Dim lErrLen As Integer = Len(ErrorStr)
                     If Not CheckInterBrAcExists(objDaily.CurrencyCode, objDaily.BranchCode, gBranchCode(objDaily.AcNo)) Then
+                        objDaily.ErrorStr = objDaily.ErrorStr & Mid(ErrorStr, lErrLen + 1)
+                        ErrorStr = Left(ErrorStr, lErrLen)
                         Return False
                     End If
 
