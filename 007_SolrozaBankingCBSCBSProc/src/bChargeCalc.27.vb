@@ -12,6 +12,7 @@ Partial Public Class bChargeCalc
         Dim mTotalCharges As Decimal
         Dim mTotalAmount As Double
         Try
+            mTotalAmount = CDbl(pAmount)
             'Retrieving slabs for selected pattern
             Dim objChargeCalc As New dChargeCalc
             Dim rsSlabs As DataTable
@@ -19,6 +20,7 @@ Partial Public Class bChargeCalc
             Dim mNoOfBlocks As Long
             Dim RetVal As Short
             RetVal = fFindSlabOnAmt(pAmount, pEndDate, rsSlabs, True)
+            If RetVal = -1 Then Return 0
             ' fFindSlabOnAmt returns a 1-based slab position, so one is taken off to index the
             ' rows.
             rsSlab = rsSlabs.Rows.Item(RetVal - 1)
@@ -27,9 +29,9 @@ Partial Public Class bChargeCalc
             If Not IsDBNull(rsSlab.Item("Flat")) AndAlso (rsSlab.Item("Flat") > 0) Then
                 mTotalCharges = rsSlab.Item("Flat")
             Else
-                ' Assigning the quotient to a Long rounds it to the nearest whole number, with
-                ' halves going to even, so 2.5 blocks becomes 2.
-                mNoOfBlocks = mTotalAmount / rsSlab.Item("BlockNo")
+                ' The quotient is rounded up before it is assigned to the Long, so a part block
+                ' counts as a whole block.
+                mNoOfBlocks = Ceil(mTotalAmount / rsSlab.Item("BlockNo"), 1)
                 ' Free blocks are deducted only when there is at least one block, so a zero count
                 ' is never made negative here.
                 If mNoOfBlocks > 0 Then
@@ -140,7 +142,7 @@ Partial Public Class bChargeCalc
                 End If
             End If
             ' Periodical runs also record how the charge was derived for each account.
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlab IsNot Nothing Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, mTotalAmount, 0, rsSlab.Item("Fixed"), rsSlab.Item("Flat"), mTotalCharges, rsSlab.Item("PatternNo"), rsSlab.Item("SubPatternNo"), rsSlab.Item("Minimum"), rsSlab.Item("Maximum"))
                 ' This relies on PrintList having just added the account's row as the last row of
                 ' rsFinalOutPut.
@@ -222,7 +224,7 @@ Partial Public Class bChargeCalc
 
             ' The detail row is filled in the same way as for locker operations, with the same
             ' reliance on the last row added by PrintList.
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlab IsNot Nothing Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, mTotalAmount, 0, rsSlab.Item("Fixed"), rsSlab.Item("Flat"), mTotalCharges, rsSlab.Item("PatternNo"), rsSlab.Item("SubPatternNo"), rsSlab.Item("Minimum"), rsSlab.Item("Maximum"))
                 With rsFinalOutPut
                     .Rows.Item(.Rows.Count - 1).Item("EffFrom") = rsSlab.Item("EffFrom")
