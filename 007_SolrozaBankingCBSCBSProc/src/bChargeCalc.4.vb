@@ -82,12 +82,13 @@ Partial Public Class bChargeCalc
                         End If
                         For Each drAcMast As DataRow In rsAcMst.Rows
                             If rsAcMst.Rows(0)("Acno") = pAcNo Then
-                                rsChgRate = objbBrGradeAcTypeChg.GetRecord(drBrGrade("BranchGrade"), drAcType("Code"), drChgDetails("ChargesNo"), "")
+                                rsChgRate = objbBrGradeAcTypeChg.GetRecord(mvarBrGrade, drAcType("Code"), drChgDetails("ChargesNo"), "")
                                 ' A charge that is not periodical for this branch jumps to
                                 ' NextBranch, skipping the remaining account types for that
                                 ' branch, not just this one.
                                 If objbBrGradeAcTypeChg.IsPeriodical(drChgDetails("ChargesNo"), drBrGrade("Code")) Then
                                 Else
+                                    objDChargeCalc.DropTableExist(mStrTmptable, True)
                                     GoTo NextBranch
                                 End If
                                 ' Each charge group reads its sub pattern from its own account
