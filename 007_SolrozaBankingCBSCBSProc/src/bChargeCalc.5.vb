@@ -51,31 +51,32 @@ Partial Public Class bChargeCalc
                 ' passes True. Otherwise the monthly minimum is used.
                 If CheckTrnExists Then
                     If blnIsForSngVch Then
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblWithbalLimit, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, False)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblWithbalLimit, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, False)
                     Else
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblWithbalLimit, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, False)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblWithbalLimit, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, False)
                     End If
                 ElseIf mvarCheckOnlyWithBal Then
                     If blnIsForSngVch Then
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblWithbalLimit, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblWithbalLimit, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
                     Else
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblWithbalLimit, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblWithbalLimit, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
                     End If
                 Else
                     If blnIsForSngVch Then
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblMinAmt, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmtForSingleVch(pAcNo, dblMinAmt, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
                     Else
-                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblMinAmt, CDate(pStartDate), CDate(pEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
+                        intNoOfDaysBelowMinAmt += objChargeCalc.GetNoOfDaysBelowMinAmt(pAcNo, dblMinAmt, CDate(datDate), CDate(datLEndDate), pPerMonthChgReq, mvarCheckOnlyWithBal)
                     End If
                 End If
                 datMthEndDt = datLEndDate
-                datDate = datLEndDate
+                ' The data layer counts both ends of a window, so the next one starts the day after.
+                datDate = DateAdd(DateInterval.Day, 1, CDate(datLEndDate))
                 datLEndDate = CDate(DateAdd(DateInterval.Month, 1, datDate))
 
                 ' If the next month would pass pEndDate, the last window is cut short at
                 ' pEndDate so a part month still gets a pass. A period of two and a half
                 ' months therefore runs three passes.
-                If CDate(datLEndDate) > CDate(pEndDate) And CDate(datDate) < CDate(pEndDate) Then
+                If CDate(datLEndDate) > CDate(pEndDate) And CDate(datDate) <= CDate(pEndDate) Then
                     datLEndDate = pEndDate
                 ElseIf CDate(datDate) >= CDate(pEndDate) Then
                     Exit Do
