@@ -92,9 +92,9 @@ Partial Public Class bChargeCalc
                 End If
             End If
 
-            If IsCalForPeriodical = 1 Then
-                ' rsTempSlab is read without a check here, so a periodic run needs a matching
-                ' slab. CInt rounds a fractional count to the nearest even integer.
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
+                ' A periodic row is listed only when a slab matched. CInt rounds a fractional
+                ' count to the nearest even integer.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(NoOfCashDeposit), pAmt, rsTempSlab.Item("Fixed"), rsTempSlab.Item("Flat"), mFinalCharges, rsTempSlab.Item("PatternNo"), rsTempSlab.Item("SubPatternNo"), rsTempSlab.Item("Minimum"), rsTempSlab.Item("Maximum"))
                 With rsFinalOutPut
                     ' The slab details go into the last row of rsFinalOutPut, so no other row may
@@ -188,7 +188,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
                 ' PrintList takes Fixed, Flat, Minimum, Maximum and the pattern numbers from the
                 ' first slab row, not the matched one. The block below then overwrites the detail
                 ' columns with the matched slab's values.
@@ -267,7 +267,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
                 ' As with cash withdrawals, PrintList gets the first slab row's values. CInt
                 ' throws an overflow error for totals beyond the Integer range.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lNoOfCashWithdrawal), pAmt, pRsSlab.Rows(0).Item("Fixed"), pRsSlab.Rows(0).Item("Flat"), mFinalCharges, pRsSlab.Rows(0).Item("PatternNo"), pRsSlab.Rows(0).Item("SubPatternNo"), pRsSlab.Rows(0).Item("Minimum"), pRsSlab.Rows(0).Item("Maximum"))
