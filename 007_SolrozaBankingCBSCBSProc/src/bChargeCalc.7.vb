@@ -54,7 +54,7 @@ Partial Public Class bChargeCalc
             If IsNothing(pChgBaseType) Then
                 mTempChargeBase = GetNoOfDaysBelowMinAmt(pAcNo, pStartDt, pEndDt)
             Else
-                If IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+                If IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                     mTempChargeBase = GetNoOfDaysBelowMinAmt(pAcNo, pStartDt, pEndDt)
                 Else
                     mTempChargeBase = pChgBaseType
@@ -68,7 +68,7 @@ CheckTrnChargeExists:
             If mSlabNo <> -1 Then
                 rsSlab = pRsSlab.Rows(mSlabNo - 1)
 
-                If Not IsDBNull(rsSlab.Item("Flat")) And rsSlab.Item("Flat") > 0 Then
+                If Not IsDBNull(rsSlab.Item("Flat")) AndAlso rsSlab.Item("Flat") > 0 Then
                     mCalculatedChg = rsSlab.Item("Flat")
                 Else
                     If rsSlab.Item("BlockNo") > 0 Then
@@ -92,7 +92,7 @@ CheckTrnChargeExists:
                     ' When free units use up the whole base, Fixed, Minimum and Maximum are
                     ' not applied at all.
                     If mChargeBase > 0 Then
-                        If IsDBNull(rsSlab.Item("Percentage")) Or rsSlab.Item("Percentage") <= 0 Then
+                        If IsDBNull(rsSlab.Item("Percentage")) OrElse rsSlab.Item("Percentage") <= 0 Then
                             If rsSlab.Item("BlockNo") > 0 Then
                                 mCalculatedChg = mChargeBase * IIf(IsDBNull(rsSlab.Item("BlockCharge")), 0, rsSlab.Item("BlockCharge"))
                             End If
@@ -123,7 +123,7 @@ CheckTrnChargeExists:
                 End If
             End If
 
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlab IsNot Nothing Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, mTempChargeBase, pAmt, rsSlab.Item("Fixed"), rsSlab.Item("Flat"), mCalculatedChg, rsSlab.Item("PatternNo"), rsSlab.Item("SubPatternNo"), rsSlab.Item("Minimum"), rsSlab.Item("Maximum"))
                 ' These fields go onto the last row of rsFinalOutPut, so that row has to be
                 ' the one written for this account just above.
@@ -173,7 +173,7 @@ CheckTrnChargeExists:
                 ' lookup below.
                 mChargeBase = GetNoOfMthsBelowMinAmt(pAcNo, pStartDt, pEndDt, mLastAmount, pPerMonthChgReq, False, mMaxCalcNoofEnt)
             Else
-                If IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+                If IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                     mChargeBase = GetNoOfMthsBelowMinAmt(pAcNo, pStartDt, pEndDt, mLastAmount, pPerMonthChgReq, False, mMaxCalcNoofEnt)
                 Else
                     mChargeBase = pChgBaseType
@@ -212,7 +212,7 @@ CheckTrnChargeExists:
                     Next
                 End If
 
-                If Not IsDBNull(rsSlab.Item("Flat")) And rsSlab.Item("Flat") > 0 Then
+                If Not IsDBNull(rsSlab.Item("Flat")) AndAlso rsSlab.Item("Flat") > 0 Then
                     mCalculatedChg = rsSlab.Item("Flat")
                 End If
             Else
@@ -233,7 +233,7 @@ CheckTrnChargeExists:
 
                     rsSlab = pRsSlab.Rows(mSlabNo - 1)
 
-                    If Not IsDBNull(rsSlab.Item("Flat")) And rsSlab.Item("Flat") > 0 Then
+                    If Not IsDBNull(rsSlab.Item("Flat")) AndAlso rsSlab.Item("Flat") > 0 Then
                         mCalculatedChg = rsSlab.Item("Flat")
                     Else
                         If rsSlab.Item("BlockNo") > 0 Then
@@ -250,7 +250,7 @@ CheckTrnChargeExists:
                         End If
 
                         If mChargeBase > 0 Then
-                            If IsDBNull(rsSlab.Item("Percentage")) Or rsSlab.Item("Percentage") <= 0 Then
+                            If IsDBNull(rsSlab.Item("Percentage")) OrElse rsSlab.Item("Percentage") <= 0 Then
                                 If rsSlab.Item("BlockNo") > 0 Then
                                     mCalculatedChg = mChargeBase * IIf(IsDBNull(rsSlab.Item("BlockCharge")), 0, rsSlab.Item("BlockCharge"))
                                 End If
