@@ -38,7 +38,7 @@ Partial Public Class bChargeCalc
             ' Decimal is 0.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = Nothing
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = Nothing
             Else
                 lChgBaseType = pChgBaseType
@@ -49,7 +49,7 @@ Partial Public Class bChargeCalc
             If lLmtExpSeq <> -1 Then
                 ' A positive flat charge replaces the whole calculation, so Fixed, Minimum and
                 ' Maximum are not applied to it.
-                If Not IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Flat")) And pRsSlab.Rows(lLmtExpSeq - 1)("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Flat")) AndAlso pRsSlab.Rows(lLmtExpSeq - 1)("Flat") > 0 Then
                     lAmt = pRsSlab.Rows(lLmtExpSeq - 1)("Flat")
                 Else
                     ' With blocks, the quantity is the base divided by BlockNo, less Free blocks,
@@ -76,7 +76,7 @@ Partial Public Class bChargeCalc
                     ' Fixed, Minimum and Maximum apply only inside this branch. A quantity of zero
                     ' or less returns 0, or the per-unit amount, unchanged.
                     If lQtyAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Percentage")) Or pRsSlab.Rows(lLmtExpSeq - 1)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Percentage")) OrElse pRsSlab.Rows(lLmtExpSeq - 1)("Percentage") <= 0 Then
                             If pRsSlab.Rows(lLmtExpSeq - 1)("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("BlockCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("BlockCharge"))
                             End If
@@ -100,7 +100,7 @@ Partial Public Class bChargeCalc
                 End If
 
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso lLmtExpSeq <> -1 Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, pRsSlab.Rows(lLmtExpSeq - 1)("Fixed"), pRsSlab.Rows(lLmtExpSeq - 1)("Flat"), lAmt, pRsSlab.Rows(lLmtExpSeq - 1)("PatternNo"), pRsSlab.Rows(lLmtExpSeq - 1)("SubPatternNo"), pRsSlab.Rows(lLmtExpSeq - 1)("Minimum"), pRsSlab.Rows(lLmtExpSeq - 1)("Maximum"))
                 ' These columns go into the last row of rsFinalOutPut, which is expected to be the
                 ' one PrintList has just written. This block must therefore stay right after that
@@ -142,7 +142,7 @@ Partial Public Class bChargeCalc
             ' so passing 0 cannot force a zero base.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
             Else
                 lChgBaseType = pChgBaseType
@@ -153,7 +153,7 @@ Partial Public Class bChargeCalc
             If llngLmtExpSeq <> -1 Then
                 lRowCol = pRsSlab.Rows(llngLmtExpSeq - 1)
 
-                If Not IsDBNull(lRowCol("Flat")) And lRowCol("Flat") > 0 Then
+                If Not IsDBNull(lRowCol("Flat")) AndAlso lRowCol("Flat") > 0 Then
                     lAmt = lRowCol("Flat")
                 Else
                     ' Free is counted in blocks when BlockNo is positive, and in base units
@@ -171,7 +171,7 @@ Partial Public Class bChargeCalc
                     End If
 
                     If lQtyAmt > 0 Then
-                        If IsDBNull(lRowCol("Percentage")) Or lRowCol("Percentage") <= 0 Then
+                        If IsDBNull(lRowCol("Percentage")) OrElse lRowCol("Percentage") <= 0 Then
                             If lRowCol("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(lRowCol("BlockCharge")), 0, lRowCol("BlockCharge"))
                             End If
@@ -191,7 +191,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso llngLmtExpSeq <> -1 Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, pRsSlab.Rows(llngLmtExpSeq - 1)("Fixed"), pRsSlab.Rows(llngLmtExpSeq - 1)("Flat"), lAmt, pRsSlab.Rows(llngLmtExpSeq - 1)("PatternNo"), pRsSlab.Rows(llngLmtExpSeq - 1)("SubPatternNo"), pRsSlab.Rows(llngLmtExpSeq - 1)("Minimum"), pRsSlab.Rows(llngLmtExpSeq - 1)("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lRowCol("EffFrom")
@@ -229,7 +229,7 @@ Partial Public Class bChargeCalc
             ' pStartDt to pEndDt.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
             Else
                 lChgBaseType = pChgBaseType
@@ -240,7 +240,7 @@ Partial Public Class bChargeCalc
 
             If llngLmtExpSeq <> -1 Then
                 lcolRow = pRsSlab.Rows(llngLmtExpSeq - 1)
-                If Not IsDBNull(lcolRow("Flat")) And lcolRow("Flat") > 0 Then
+                If Not IsDBNull(lcolRow("Flat")) AndAlso lcolRow("Flat") > 0 Then
                     lAmt = lcolRow("Flat")
                 Else
                     ' Free is counted in blocks when BlockNo is positive, and in withdrawals
@@ -257,7 +257,7 @@ Partial Public Class bChargeCalc
                         lAmt = lQtyAmt * IIf(IsDBNull(lcolRow("PerUnitCharge")), 0, lcolRow("PerUnitCharge"))
                     End If
                     If lQtyAmt > 0 Then
-                        If IsDBNull(lcolRow("Percentage")) Or lcolRow("Percentage") <= 0 Then
+                        If IsDBNull(lcolRow("Percentage")) OrElse lcolRow("Percentage") <= 0 Then
                             If lcolRow("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(lcolRow("BlockCharge")), 0, lcolRow("BlockCharge"))
                             End If
@@ -277,7 +277,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso llngLmtExpSeq <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, lcolRow("Fixed"), lcolRow("Flat"), lAmt, lcolRow("PatternNo"), lcolRow("SubPatternNo"), lcolRow("Minimum"), lcolRow("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lcolRow("EffFrom")
