@@ -38,7 +38,7 @@ Partial Public Class bChargeCalc
                 rrPerSlab = pRsSlab.Rows(mRowCnt - 1)
                 ' A positive Flat value wins outright. Fixed, Minimum and Maximum are then not
                 ' applied.
-                If Not IsDBNull(rrPerSlab.Item("Flat")) And rrPerSlab.Item("Flat") > 0 Then
+                If Not IsDBNull(rrPerSlab.Item("Flat")) AndAlso rrPerSlab.Item("Flat") > 0 Then
                     mCalculatedCharges = rrPerSlab.Item("Flat")
                 Else
                     If rrPerSlab.Item("BlockNo") > 0 Then
@@ -61,7 +61,7 @@ Partial Public Class bChargeCalc
 
                     If mPerUnitCalculated > 0 Then
                         ' A positive Percentage takes precedence over BlockCharge.
-                        If IsDBNull(rrPerSlab.Item("Percentage")) Or rrPerSlab.Item("Percentage") <= 0 Then
+                        If IsDBNull(rrPerSlab.Item("Percentage")) OrElse rrPerSlab.Item("Percentage") <= 0 Then
                             If rrPerSlab.Item("BlockNo") > 0 Then
                                 mCalculatedCharges = mPerUnitCalculated * IIf(IsDBNull(rrPerSlab.Item("BlockCharge")), 0, _
                                     rrPerSlab.Item("BlockCharge"))
@@ -88,8 +88,8 @@ Partial Public Class bChargeCalc
                 End If
             End If
             mFinalApplCharges = mCalculatedCharges
-            If IsCalForPeriodical = 1 Then
-                PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(mBlockNo), 0, CDec(rrPerSlab.Item("Fixed")), CDec(rrPerSlab.Item("Flat")), mFinalApplCharges, _
+            If IsCalForPeriodical = 1 AndAlso rrPerSlab IsNot Nothing Then
+                PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(mBlockNo), 0, CDec(rrPerSlab.Item("Fixed")), CDec(IIf(IsDBNull(rrPerSlab.Item("Flat")), 0, rrPerSlab.Item("Flat"))), mFinalApplCharges, _
                     CStr(rrPerSlab.Item("PatternNo")), CStr(rrPerSlab.Item("SubPatternNo")), CDec(rrPerSlab.Item("Minimum")), _
                     CDec(rrPerSlab.Item("Maximum")))
                 ' These values go on the last row of rsFinalOutPut, so the row from PrintList
@@ -101,9 +101,10 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1)("SlabTo") = rrPerSlab.Item("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = rrPerSlab.Item("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = rrPerSlab.Item("Fixed")
-                    ' This excludes Fixed. For example, a final charge of 55 with Fixed 5 is
+                    ' This excludes Fixed where Fixed was added. For example, a final charge of 55 with Fixed 5 is
                     ' reported as 50.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = mFinalApplCharges - rrPerSlab.Item("Fixed")
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = IIf(Not IsDBNull(rrPerSlab.Item("Flat")) AndAlso rrPerSlab.Item("Flat") > 0, _
+                        mFinalApplCharges, mFinalApplCharges - rrPerSlab.Item("Fixed"))
                     .Rows(.Rows.Count - 1)("MinCharges") = rrPerSlab.Item("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = rrPerSlab.Item("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = mFinalApplCharges
