@@ -81,10 +81,10 @@ GotoUpdateDaily:
                     If blnStaxApplicable = True Or blnChargesAtDayEndTime = True Then
                         .TrnProcessType = TransProcessEnum.tpVchTxn
                         If Not .InsertUpdateRecord(DataUpdateEnum.duForDailyVoucher) Then
-                            ' The event carries ErrorStr as it stood before the voucher's own
-                            ' error text is appended.
-                            RaiseEvent ErrorProcess(ErrorStr)
+                            ' The event carries ErrorStr with the voucher's own error text
+                            ' appended.
                             ErrorStr = ErrorStr & .ErrorStr
+                            RaiseEvent ErrorProcess(ErrorStr)
                             GoTo ErrLine
                         Else
                             ' These ByRef values go back to the caller so the next voucher can be
@@ -348,7 +348,7 @@ ErrLine:
             End If
             ' An empty, null or "0" sub-pattern falls back to the caller's pSubPatNo, or to "001"
             ' when that is blank.
-            If IsDBNull(vSubPatNo) Or Trim(vSubPatNo) = "" Or vSubPatNo = "0" Then
+            If IsDBNull(vSubPatNo) OrElse Trim(vSubPatNo) = "" OrElse vSubPatNo = "0" Then
                 If Trim(pSubPatNo) = "" Then
                     vSubPatNo = vcDefMstSubPatNo
                 Else
