@@ -237,6 +237,7 @@ Partial Public Class bChargeCalcARS
                 If Not (IsDBNull(lRS.Rows(0).Item("Exempted")) = True) Then
                     If lRS.Rows(0).Item("Exempted") = 1 Then
                         GetRunTimeChgForPatternSubPattern = lChgAmount
+                        Exit Function
                     End If
                 End If
             End If
