@@ -99,7 +99,7 @@ Partial Public Class bChargeCalcARS
             rsE = hCBSData.GetPatSubPatTypeRule(PatNo, strSubPat, TCalcBasis, TRate, lRuleNo, TBaseType)
 
             '   Check Slabs for Pat & Sunpat and Get the ApplyAmtt ype 
-            If rsABMTS.Rows.Count <> 0 Then
+            If rsABMTS.Rows.Count <> 0 AndAlso rsE.Rows.Count <> 0 Then
                 ' The rule row's amount type is used only when slabs exist; with no slabs it
                 ' is forced to 0.
                 ApplyAmtType = rsE.Rows(0).Item("ApplyAmtType")
@@ -120,7 +120,7 @@ Partial Public Class bChargeCalcARS
 
             ' In a back-period run, a charge with frequency 1 or no frequency yields 0, and no
             ' output row is written.
-            If (IsDBNull(rsA.Rows(0).Item("Frequency")) Or rsA.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
+            If (IsDBNull(rsA.Rows(0).Item("Frequency")) OrElse rsA.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
                 CalFlatCharge = 0
             Else
                 prevFromDate = CDate(trnDate)
@@ -273,7 +273,7 @@ Partial Public Class bChargeCalcARS
             TrnCheck = CDate(pTrnDate)
 
             ' In a back-period run, a charge with frequency 1 or no frequency yields 0.
-            If (IsDBNull(rsA.Rows(0).Item("Frequency")) Or rsA.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
+            If (IsDBNull(rsA.Rows(0).Item("Frequency")) OrElse rsA.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
                 CalFlatCharge = 0
             Else
                 prevFromDate = CDate(trnDate)
