@@ -53,7 +53,7 @@ Partial Public Class bChargeCalcARS
             If mCharges.GetRecord(CType(pChargeNo, EnumCharges.ChargesEnum)) Then
                 ' Only non-periodical charges are computed here. A null or "1" IsPeriodical leaves
                 ' the result at its default of 0, as does a charge number with no record.
-                If Not (IsDBNull(mCharges.IsPeriodical) Or mCharges.IsPeriodical = "1") Then
+                If Not (IsDBNull(mCharges.IsPeriodical) OrElse mCharges.IsPeriodical = "1") Then
                     rsPLAcDetail = dDBChargeCalc.GetAcNoBrGradeAcTypeChg(pAcNo, pChargeNo, 0, 0, 0)
                     ' Cleared here so a message from an earlier call is not carried into this one.
                     ErrorStr = ""
