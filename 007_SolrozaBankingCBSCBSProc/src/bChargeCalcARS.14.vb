@@ -83,7 +83,7 @@ Partial Public Class bChargeCalcARS
                 vBaseType = rsPatSubTypeRule.Rows(0).Item("BaseType")
                 vToDate = CDate(pTrnDate)
                 vFromDate = CDate(pTrnDate)
-2:              If (IsDBNull(rsBrLedger.Rows(0).Item("Frequency")) Or rsBrLedger.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
+2:              If (IsDBNull(rsBrLedger.Rows(0).Item("Frequency")) OrElse rsBrLedger.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
                     vBal = 0
                     GoTo ErrLine
                 End If
