@@ -251,6 +251,7 @@ Partial Public Class bChargeCalcARS
             If Not mPatSubType Is Nothing Then
                 If mPatSubType.Rows.Count <> 0 AndAlso Not (IsDBNull(mPatSubType.Rows(0).Item("Exempted"))) AndAlso mPatSubType.Rows(0).Item("Exempted") = 1 Then
                     GetRunTimeCommForDailyDep = 0
+                    Exit Function
                 End If
             End If
 
@@ -299,7 +300,7 @@ Partial Public Class bChargeCalcARS
                     RetRow = fFindSlabOnAmt(pSlabValue, mSearchDate, _
                                                  mPatSubPatSlabs, True)
 
-                    GetRunTimeCommForDailyDep = 6
+                    GetRunTimeCommForDailyDep = 0
 
                 Case Else
                     bApplyDeposit = False
@@ -332,12 +333,14 @@ Partial Public Class bChargeCalcARS
                     'WHETHER FLAT AMT/PERCENTILE
                     'NOT USING row.Item("Field") in comparision since it will compare the value not the field
                     mCommToPayFix = mPatSubPatSlabs.Rows(0).Item("Flat")
+                    mGrandTotalComm = mGrandTotalComm + mCommToPayFix
                 Else
                     ' mSlabStart is reused as a row counter here, and the value returned by
                     ' GetPatSubPatTypeRule is overwritten.
                     mSlabStart = 0
                     For Each mRowSlab As DataRow In mPatSubPatSlabs.Rows
                         mSlabStart = mSlabStart + 1
+                        mCommToPayFix = 0
 
                         'If Above the Slab，then the Commission value should be equal the field "mCommSlab",this may be less than "SlabHigh"
                         If mSlabValue > mRowSlab("SlabTo") Then
