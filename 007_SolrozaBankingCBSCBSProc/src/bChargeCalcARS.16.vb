@@ -93,10 +93,10 @@ Partial Public Class bChargeCalcARS
                                                     'Tax Calculated Above Charges
                                                     'This condition is checked when Service Tax Percentage being changed in Authorization, Print, View or Cancellation
                                                     If pDefChg_CommAmt > 0 AndAlso HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request IsNot Nothing AndAlso ((HttpContext.Current.Request("Autho") = 1) Or (HttpContext.Current.Request("IsView") = 1) Or (HttpContext.Current.Request("PrintPage") = 1) Or HttpContext.Current.Request("IsDel") > 0) Then
-                                                        LocTaxPercChg = pInOutComm_Chg * LocPerc / 100
+                                                        LocTaxPercChg = pInOutComm_Chg * 100 / (100 + LocPerc)
 
                                                         'Taking the Charges after deducting the Service Tax to recalculate Service Tax
-                                                        LocTaxPercChg = (pInOutComm_Chg - LocTaxPercChg) * LocPerc / 100
+                                                        LocTaxPercChg = LocTaxPercChg * LocPerc / 100
 
                                                     Else
                                                         LocTaxPercChg = pInOutComm_Chg * LocPerc / 100
