@@ -24,6 +24,7 @@ Partial Public Class bChargeCalcARS
         Dim oSTaxAddOns As dSTaxAddOns
         Dim oSTaxPatterns As dSTaxPatterns
         Dim mGlAcNo As Double
+        Dim mAddOnGlAcNo As Double
         Dim mSTaxVoucherInfo As String
         Dim mPrincipleVoucherInfo As String
         Dim mSTaxBreakUpInfo As String
@@ -198,9 +199,9 @@ Partial Public Class bChargeCalcARS
                                         oSTaxAddOns = New dSTaxAddOns
                                         rsAddOns = oSTaxAddOns.GetListByTax_PatternCode(mTaxHeadCode, mTaxPatCode)
 
-                                        ' The tax head line, voucher info and returned total are
-                                        ' built only inside this block. With no add-on rows the
-                                        ' function returns 0 and empty voucher info.
+                                        ' Only the add-on loop runs inside this block. The tax head
+                                        ' line, voucher info and returned total are built after it,
+                                        ' with or without add-on rows.
                                         If rsAddOns.Rows.Count <> 0 Then
 
                                             For Each rowdt As DataRow In rsAddOns.Rows
@@ -210,7 +211,7 @@ Partial Public Class bChargeCalcARS
                                                 mAddOnRate = CSng(IIf(IsDBNull(rowdt("Rate")), 0, rowdt("Rate")))
                                                 mAddOnExemption = CSng(IIf(IsDBNull(rowdt("Exemption")), 0, rowdt("Exemption")))
 
-                                                If mAddOnRate > 0 Then
+                                                If mAddOnRate > 0 And mSTaxRate > 0 Then
 
                                                     ' Each add-on's share of the tax is its rate over
                                                     ' the main rate, for example 18.00 * 2 / 18 = 2.00,
@@ -230,7 +231,7 @@ Partial Public Class bChargeCalcARS
                                                                 If Not HttpContext.Current.Request Is Nothing Then
                                                                     If ((HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 _
                                                                     Or HttpContext.Current.Request("IsDel") > 0)) Then
-                                                                        pInOutComm_Chg = pInOutComm_Chg - mSTaxAddonAmt
+                                                                        ' The add-on is already part of the tax deducted above.
                                                                     End If
                                                                 End If
                                                             End If
@@ -246,13 +247,14 @@ Partial Public Class bChargeCalcARS
                                                 End If
 
                                                 If mSTaxAddonAmt > 0 Then
-                                                    mGlAcNo = CDbl(IIf(IsDBNull(rowdt("GlAcNo")), 0, rowdt("GlAcNo")))
+                                                    mAddOnGlAcNo = CDbl(IIf(IsDBNull(rowdt("GlAcNo")), 0, rowdt("GlAcNo")))
 
                                                     mAddOnBreakUpInfo = mAddOnBreakUpInfo & "AddOn Tax " & "^" & rowdt("Descr") & "^" & mSTaxAddonAmt & "|"
-                                                    mAddOnVoucherInfo = mAddOnVoucherInfo & rowdt("TaxAddONItemCode") & "^" & oSTax.STaxPatCode & "^" & pChargesNo & "^" & mSTaxAddonAmt & "^" & mGlAcNo & "^" & pRetPLAcno & "|"
+                                                    mAddOnVoucherInfo = mAddOnVoucherInfo & rowdt("TaxAddONItemCode") & "^" & oSTax.STaxPatCode & "^" & pChargesNo & "^" & mSTaxAddonAmt & "^" & mAddOnGlAcNo & "^" & pRetPLAcno & "|"
 
                                                 End If
                                             Next
+                                        End If
 
                                             ' Add-ons are carved out of the computed tax, not
                                             ' added to it. With tax 18.00 at 18% and one 2%
@@ -274,7 +276,6 @@ Partial Public Class bChargeCalcARS
                                             ' voucher, then each add-on voucher terminated by "|".
                                             ' Fields within each voucher are separated by "^".
                                             pOutSTaxVoucherInfo = mPrincipleVoucherInfo & "|" & mSTaxVoucherInfo & "|" & mAddOnVoucherInfo
-                                        End If
 
                                         Exit Function
                                     End If
