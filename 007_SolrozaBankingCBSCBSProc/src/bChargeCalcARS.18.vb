@@ -111,8 +111,8 @@ Partial Public Class bChargeCalcARS
 
                     mTmpDate = mStartDate.Day
                     ' mTmpDate is reset to the start day, so mEndDate begins equal to mStartDate.
-                    ' CDate reads this string in the current culture's date order.
-                    mEndDate = CDate(mTmpDate & "-" & Month(mStartDate) & "-" & Year(mStartDate))
+                    ' DateSerial builds the date from its parts, whatever the current culture.
+                    mEndDate = DateSerial(Year(mStartDate), Month(mStartDate), mTmpDate)
 
                     If dbCharges.DBType = Solroza.Banking.CBS.Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                         ' The table name carries the terminal id, so each terminal reads its own
@@ -127,6 +127,7 @@ Partial Public Class bChargeCalcARS
 
                         mTmpDate = 31
                         mCreditCount = 0
+                        mReducedAccountBalance = 0
                         If (Month(mStartDate) = 4 Or Month(mStartDate) = 6 Or Month(mStartDate) = 9 Or Month(mStartDate) = 11) Then
                             mTmpDate = 30
                         End If
@@ -140,7 +141,7 @@ Partial Public Class bChargeCalcARS
                         ' ChgFreq 0 means a period runs from the start day to the end of that
                         ' month. In a year divisible by 4, a February start ends on day 29.
                         If Me.ChgFreq = 0 Then 'i.e Monthly
-                            mEndDate = CDate(mTmpDate & "-" & Month(mStartDate) & "-" & Year(mStartDate))
+                            mEndDate = DateSerial(Year(mStartDate), Month(mStartDate), mTmpDate)
                         Else    'i.e Quarterly
                             mEndDate = CDate(Me.EndDate)
                         End If
@@ -202,8 +203,8 @@ Partial Public Class bChargeCalcARS
                                 mReducedAccountBalance = mReducedAccountBalance + 1
                             End If
                         End If
-                        ' mReducedAccountBalance is never reset between periods, so drops from
-                        ' earlier periods still count here.
+                        ' mReducedAccountBalance is reset at the start of each period, so only
+                        ' drops in this period count here.
                         If mReducedAccountBalance > 0 Then
                             mFlag = 1
                         Else
@@ -297,7 +298,7 @@ Partial Public Class bChargeCalcARS
                         If Val(mcol6(ClosingCount)) > 0 Then
                             If MinChargeAmt > Val(mcol6(ClosingCount)) Then
                                 ChargeAmt = Val(mcol6(ClosingCount))
-                                dbaccountData.Charges = MinChargeAmt + ChargeAmt + mVal
+                                dbaccountData.Charges = ChargeAmt + mVal
                             End If
                         End If
 
@@ -328,7 +329,7 @@ Partial Public Class bChargeCalcARS
                                 row("Fixed") = 0
                                 row("CalculatedCharges") = ChargeAmt
                                 row("MinCharges") = mcol3(ClosingCount)
-                                row("MaxCharges") = mCol4(ClosingCount)
+                                row("MaxCharges") = mCol5(ClosingCount)
                                 row("FinalApplChg") = ChargeAmt
 
                                 .Rows.Add(row)
@@ -339,10 +340,8 @@ Partial Public Class bChargeCalcARS
 
                         j = 1
                         If Me.ChgFreq = 0 Then
-                            ' DateAdd keeps the day of the month and clamps it to the month's
-                            ' length. A start on day 31 moves to day 30 in a 30-day month and
-                            ' stays on 30 afterwards.
-                            mStartDate = DateAdd("m", 1, mStartDate)
+                            ' Each later period starts on the first day of the following month.
+                            mStartDate = DateSerial(Year(mStartDate), Month(mStartDate) + 1, 1)
                         Else
                             mStartDate = DateAdd("m", 3, mStartDate)
                         End If
@@ -440,7 +439,7 @@ Partial Public Class bChargeCalcARS
                 Else
                     mEntryCount = dbCharges.FindAcEntriesInPeriod(pAcNo, CDate(pStartDt), CDate(pEndDt), False, "")
                 End If
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 If pIsForChgcalc = True Then
                     mEntryCount = dbCharges.FindAcEntriesInPeriod(pAcNo, CDate(pStartDt), CDate(pEndDt), True, mStrTmptable)
                 Else
@@ -455,7 +454,7 @@ Partial Public Class bChargeCalcARS
             mSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
             If mSlabNo <> -1 Then
                 ' A positive Flat charge is final and skips Fixed, Minimum and Maximum.
-                If Not IsDBNull(pRsSlab.Rows(mSlabNo - 1).Item("Flat")) And pRsSlab.Rows(mSlabNo - 1).Item("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(mSlabNo - 1).Item("Flat")) AndAlso pRsSlab.Rows(mSlabNo - 1).Item("Flat") > 0 Then
                     mChg = CDec(pRsSlab.Rows(mSlabNo - 1).Item("Flat"))
                 Else
                     If pRsSlab.Rows(mSlabNo - 1).Item("BlockNo") > 0 Then
@@ -481,7 +480,7 @@ Partial Public Class bChargeCalcARS
                     ' For positive units this step replaces the per-unit charge. Percentage is a
                     ' percent of the unit count, not of pAmt.
                     If mUnits > 0 Then
-                        If IsDBNull(pRsSlab.Rows(mSlabNo - 1).Item("Percentage")) Or pRsSlab.Rows(mSlabNo - 1).Item("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(mSlabNo - 1).Item("Percentage")) OrElse pRsSlab.Rows(mSlabNo - 1).Item("Percentage") <= 0 Then
                             If pRsSlab.Rows(mSlabNo - 1).Item("BlockNo") > 0 Then
                                 mChg = mUnits * IIf(IsDBNull(pRsSlab.Rows(mSlabNo - 1).Item("BlockCharge")), 0, pRsSlab.Rows(mSlabNo - 1).Item("BlockCharge"))
                             End If
@@ -505,7 +504,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso mSlabNo <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(mEntryCount), pAmt, CDec(pRsSlab.Rows(mSlabNo - 1).Item("Fixed")), _
                     CDec(pRsSlab.Rows(mSlabNo - 1).Item("Flat")), mChg, CStr(pRsSlab.Rows(mSlabNo - 1).Item("PatternNo")), _
                     CStr(pRsSlab.Rows(mSlabNo - 1).Item("SubPatternNo")), CDec(pRsSlab.Rows(mSlabNo - 1).Item("Minimum")), _
