@@ -62,6 +62,7 @@ Partial Public Class bChargeCalcARS
             If IsDBNull(rsSubPat.Rows(0).Item("Exempted")) = False Then
                 If rsSubPat.Rows(0).Item("Exempted") = 1 Then
                     GetChgForPatSubPat_ValueFinder = 0
+                    Exit Function
                 End If
             End If
             rsSlabs = dChgCalc.GetPatSubPatSlabs(lvarSP, pSubPatternNo)
