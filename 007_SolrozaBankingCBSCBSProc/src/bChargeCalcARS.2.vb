@@ -86,9 +86,9 @@ Partial Public Class bChargeCalcARS
                                     ' The yearly folio variant also passes the financial year
                                     ' start date. GroupCode 14 sets the extra flag in both
                                     ' variants.
-                                    rsAcMst = objAccounts.GetRangeOfRecordsForAcMst(recAcType("Code"), recBr("Code"), 0, CheckTrnExists, Startdate, EndDate, intFreqMonths, blnGetPeriodicalFreeMonths, IIf(rec("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate)
+                                    rsAcMst = objAccounts.GetRangeOfRecordsForAcMst(recAcType("Code"), recBr("Code"), 0, CheckTrnExists, Startdate, EndDate, intFreqMonths, blnGetPeriodicalFreeMonths, IIf(Not IsDBNull(rec("GroupCode")) AndAlso rec("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate)
                                 Else
-                                    rsAcMst = objAccounts.GetRangeOfRecordsForAcMst(recAcType("Code"), recBr("Code"), 0, CheckTrnExists, Startdate, EndDate, intFreqMonths, blnGetPeriodicalFreeMonths, IIf(rec("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype)
+                                    rsAcMst = objAccounts.GetRangeOfRecordsForAcMst(recAcType("Code"), recBr("Code"), 0, CheckTrnExists, Startdate, EndDate, intFreqMonths, blnGetPeriodicalFreeMonths, IIf(Not IsDBNull(rec("GroupCode")) AndAlso rec("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype)
                                 End If
 
 
@@ -131,7 +131,7 @@ Partial Public Class bChargeCalcARS
                             ' per-branch, per-account-type transaction table built before the
                             ' account loop. It is built only for range runs, never for a single
                             ' account.
-                            If rec("GroupCode") = 10 And rec("ChargesNo") <> "153" And rec("ChargesNo") <> "154" And rec("ChargesNo") <> "9033" Then
+                            If Not IsDBNull(rec("GroupCode")) AndAlso rec("GroupCode") = 10 And rec("ChargesNo") <> "153" And rec("ChargesNo") <> "154" And rec("ChargesNo") <> "9033" Then
 
                                 ' for folio all the charge entries must be calculated without regarding the period
 
@@ -162,15 +162,14 @@ Partial Public Class bChargeCalcARS
                             mTotalMsg = "No. Of Records " & rsAcMst.Rows.IndexOf(recAcMst).ToString & "\" & rsAcMst.Rows.Count
                             If StartChargeNo <> 9033 Then
                                 If Not blnPeriodical Then
-                                    ' This jumps to Exit_For, which sits at the end of the
-                                    ' account-type loop. It skips the remaining branches of this
-                                    ' account type, the temp table drop and UpdateChgPaidDates,
-                                    ' then carries on with the next account type.
-                                    If IsCalForPeriodical = 1 Then GoTo Exit_For
+                                    ' This leaves the account loop for this branch. The temp table
+                                    ' is still dropped below, the next branch follows and
+                                    ' UpdateChgPaidDates still runs for the account type.
+                                    If IsCalForPeriodical = 1 Then Exit For
                                 End If
                             End If
                             vcMstSubCat = vcDefMstSubPatNo
-                            If IsDBNull(rec("GroupCode")) Or rec("GroupCode") = 0 Then
+                            If IsDBNull(rec("GroupCode")) OrElse rec("GroupCode") = 0 Then
                                 vcMstSubCat = vcDefMstSubPatNo
 
                             ElseIf rec("GroupCode") = 1 Then
@@ -221,6 +220,7 @@ Partial Public Class bChargeCalcARS
                             mvarAcName = IIf(IsDBNull(recAcMst("Name")), "", recAcMst("Name"))
                             mvarOpDt = recAcMst("OpeningDate")
 
+                            Dim intRowsBefore As Integer = If(rsFinalOutPut Is Nothing, 0, rsFinalOutPut.Rows.Count)
                             RaiseEvent InfoMsg(recAcMst("Acno"))
                             If pForSingleAcNo = 0 Then
                                 ' Not every account query returns YearlyFolio, so its presence is
@@ -242,12 +242,12 @@ Partial Public Class bChargeCalcARS
                             End If
 
                             ' The column is added on first use. The name is written onto the last
-                            ' output row, so fCalculateChgForAcNo is expected to have appended
-                            ' this account's row.
+                            ' output row only when fCalculateChgForAcNo has appended a row for
+                            ' this account.
                             If Not rsFinalOutPut.Columns.Contains("AcName") = True Then
                                 rsFinalOutPut.Columns.Add("AcName", Type.GetType("System.String"))
                             End If
-                            If rsFinalOutPut.Rows.Count >= 1 Then
+                            If rsFinalOutPut.Rows.Count >= 1 AndAlso rsFinalOutPut.Rows.Count > intRowsBefore Then
                                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
                             End If
                         Next
