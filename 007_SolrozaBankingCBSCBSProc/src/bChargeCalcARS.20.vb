@@ -26,7 +26,7 @@ Partial Public Class bChargeCalcARS
                 ' Without an explicit base, the charge is driven by the number of cheque deposits
                 ' in the period.
                 ChgBaseAmt = FindNoOfChequeDeposit(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 ChgBaseAmt = FindNoOfChequeDeposit(pAcNo, pStartDt, pEndDt) 'CASE WHEN CHANGE BASED ON MAX BAL SLAB
             Else
                 ChgBaseAmt = pChgBaseType
@@ -36,7 +36,7 @@ Partial Public Class bChargeCalcARS
             intRow = fFindSlabOnAmt(ChgBaseAmt, pEndDt, pRsSlab, True)
 
             If intRow <> -1 Then    'WHEN SLAB RECORD IS FOUND
-                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) And pRsSlab.Rows(0)("Flat") > 0 Then    'FLAT
+                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) AndAlso pRsSlab.Rows(0)("Flat") > 0 Then    'FLAT
                     pCharge = pRsSlab.Rows(0)("Flat")
                 Else
                     If pRsSlab.Rows(0)("BlockNo") > 0 Then 'BLOCKWISE
@@ -60,7 +60,7 @@ Partial Public Class bChargeCalcARS
                     ' When Free uses up the whole base, the charge stays 0 or the per-unit amount,
                     ' and no Minimum is applied.
                     If mBaseAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) Or pRsSlab.Rows(0)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) OrElse pRsSlab.Rows(0)("Percentage") <= 0 Then
                             If pRsSlab.Rows(0)("BlockNo") > 0 Then
                                 pCharge = ((mBaseAmt) * IIf(IsDBNull(pRsSlab.Rows(0)("BlockCharge")), 0, pRsSlab.Rows(0)("BlockCharge")))
                             End If
