@@ -246,7 +246,7 @@ Partial Public Class bChargeCalcARS
 
                 ' A positive flat amount is the whole charge, and Fixed, Minimum and Maximum are
                 ' not applied to it.
-                If Not IsDBNull(dr("Flat")) And dr("Flat") > 0 Then
+                If Not IsDBNull(dr("Flat")) AndAlso dr("Flat") > 0 Then
                     FChGForCashDepositForAmount = dr("Flat")
 
                 Else
@@ -276,7 +276,7 @@ Partial Public Class bChargeCalcARS
 
                     If mTAmt > 0 Then
 
-                        If IsDBNull(dr("Percentage")) Or dr("Percentage") <= 0 Then
+                        If IsDBNull(dr("Percentage")) OrElse dr("Percentage") <= 0 Then
 
                             If dr("BlockNo") > 0 Then
                                 FChGForCashDepositForAmount = mTAmt * IIf(IsDBNull(dr("BlockCharge")), 0, dr("BlockCharge"))
@@ -314,7 +314,7 @@ Partial Public Class bChargeCalcARS
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso spos <> -1 Then
 
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(mNoOfTrn), pAmt,
                           CDec(dr("Fixed")), CDec(dr("Flat")), FChGForCashDepositForAmount, CStr(dr("PatternNo")),
@@ -459,7 +459,7 @@ Partial Public Class bChargeCalcARS
         Dim f As Double
         f = Int(x * Factor)
         ' For Factor 1, x = 2.3 gives 3 and x = -2.3 gives -2, and a whole x returns unchanged.
-        Ceil = (f + IIf(x = f, 0, 1)) / Factor
+        Ceil = (f + IIf(x * Factor = f, 0, 1)) / Factor
     End Function
 
 End Class
