@@ -354,7 +354,7 @@ Partial Public Class bocc
                         Exit Function
                     ElseIf CDate(mbillsLimit.RenewalDate) < DateTime.FromOADate(CDate(purchasedate).ToOADate + 10) Then
 
-                        ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), CDate(mbillsLimit.RenewalDate))
+                        ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), CDate(mbillsLimit.RenewalDate)) & "|"
                     End If
                     ' Example: sanction 100000, used 90000, current 15000 gives 10000 available
                     ' and an excess of 5000. Equality with the sanction passes.
@@ -388,7 +388,7 @@ Partial Public Class bocc
                             Exit Function
                         ElseIf CDate(mbillsLimit.RenewalDate) < DateTime.FromOADate(CDate(purchasedate).ToOADate + 10) Then
 
-                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), CDate(mbillsLimit.RenewalDate))
+                            ValidLimit = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1148"), CDate(mbillsLimit.RenewalDate)) & "|"
                         End If
                         If mbillsLimit.usedlimit + pCurPurAmt > mbillsLimit.sanctionlimit Then
 
