@@ -510,10 +510,7 @@ Partial Public Class uDailyTransactions
                                    "<AttachmentPath></AttachmentPath>"
             End If
 
-            alertRequest = alertRequest & "<SUBJECT>Transaction deletion for tdbatch number " & lngTdBatchNumber & " </SUBJECT>" & _
-                                  "<ANYATTACHMENT>0</ANYATTACHMENT>" & _
-                                  "<AttachmentPath></AttachmentPath>" & _
-                                  "<ENTRYBY>" & intOperator & "</ENTRYBY>" & _
+            alertRequest = alertRequest & "<ENTRYBY>" & intOperator & "</ENTRYBY>" & _
                            "</VSTLREQUEST>"
 
             alertResponse = objAlert.AlertGeneration(alertRequest)
