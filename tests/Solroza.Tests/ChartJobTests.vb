@@ -107,4 +107,39 @@ Public Class ChartJobTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub J04_ACorrectedBranchRateIsLoggedAlone()
+        Client.Run(AddressOf BranchCorrectionScenario)
+    End Sub
+
+    ' The SB branch parameters of branch 1001 at 4%, then corrected to 4.5% alone: the correction's
+    ' history batch (kept under branch 9999) holds the rate, and no entry for the provision amount or the
+    ' repayment-schedule flag the correction left as stored.
+    Private Shared Sub BranchCorrectionScenario()
+        Dim br As New bAccountTypeBr
+        Dim exists As Boolean = br.GetRecord(10, 1001, "INR")
+        br.Code = 10 : br.BranchCode = 1001 : br.CurrencyCode = "INR"
+        br.MinCreditInterestRate = 3D : br.MaxCreditInterestRate = 6D : br.CreditInterestRate = 4D
+        br.AddEdit = If(exists, AcAddEditEnum.Modify, AcAddEditEnum.Add) : br.LastCorrectionOpr = 1 : br.CorrectedNode = 3
+        Assert.True(br.InsertUpdateRecord(If(exists, DataUpdateEnum.Update, DataUpdateEnum.Insert)))
+
+        Dim fix As New bAccountTypeBr
+        Assert.True(fix.GetRecord(10, 1001, "INR"))
+        fix.CreditInterestRate = 4.5D
+        fix.AddEdit = AcAddEditEnum.Modify : fix.LastCorrectionOpr = 1 : fix.CorrectedNode = 3
+        Assert.True(fix.IsValid())
+        Assert.True(fix.InsertUpdateRecord(DataUpdateEnum.Update))
+        Dim names As New bChangeHistory
+        Dim table As Short = names.GetTableCode("AccountTypeBranchParameters")
+        Dim inr As New bCurrency
+        Assert.True(inr.GetRecord("INR"))
+        Dim rate As New bChangeHistory
+        Assert.True(rate.GetRecord(9999, fix.iBatchID, table, names.GetFieldCode("AccountTypeBranchParameters", "CreditInterestRate"), inr.NumCode, 0))
+        Assert.Equal(4D, CDec(rate.OldValue))
+        Assert.Equal(4.5D, CDec(rate.NewValue))
+        For Each field In {"SBCAIntProvisionAmt", "IntAsPerRepaySch"}
+            Assert.False(New bChangeHistory().GetRecord(9999, fix.iBatchID, table, names.GetFieldCode("AccountTypeBranchParameters", field), inr.NumCode, 0))
+        Next
+    End Sub
+
 End Class
