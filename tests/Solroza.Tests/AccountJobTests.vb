@@ -67,6 +67,34 @@ Public Class AccountJobTests
         Assert.Equal("Duplicate record NIKHIL SEN|", again.ErrorStr)
     End Sub
 
+    <Fact>
+    Public Sub AnAccountMastersCorrectionsLogOnlyWhatChanged()
+        Client.Run(AddressOf MasterCorrectionScenario)
+    End Sub
+
+    ' The account master corrected twice as the correction screen saves it: a minimum spread of 0.5 over
+    ' the floating rate, then the operating memo alone; each correction's history holds only its own field.
+    Private Shared Sub MasterCorrectionScenario()
+        Dim ac As bAccounts = OpenSb(NewCustomer(1001, "KIRAN JOSHI", customerType:=1), "KIRAN JOSHI", 0)
+        Dim spread As New bAccountMaster
+        Assert.True(spread.GetRecord(ac.AcNo))
+        spread.AddEdit = EnumClass.AcAddEditEnum.Modify : spread.lngUserID = 1
+        spread.minSpreadRate = 0.5D
+        Assert.True(spread.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim names As New bChangeHistory
+        Dim hist As DataTable = names.GetListByBatchId(spread.iCorrectionBatchID, 1001)
+        Assert.Equal({names.GetFieldCode("AccountMaster", "minSpreadRate")}, hist.Rows.Cast(Of DataRow).Select(Function(r) CShort(r("FieldCode"))).ToArray())
+
+        Dim memo As New bAccountMaster
+        Assert.True(memo.GetRecord(ac.AcNo))
+        Assert.Equal(0.5D, memo.minSpreadRate)
+        memo.AddEdit = EnumClass.AcAddEditEnum.Modify : memo.lngUserID = 1
+        memo.SignatoriesMemo = "SELF"
+        Assert.True(memo.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        hist = names.GetListByBatchId(memo.iCorrectionBatchID, 1001)
+        Assert.Equal({names.GetFieldCode("AccountMaster", "SignatoriesMemo")}, hist.Rows.Cast(Of DataRow).Select(Function(r) CShort(r("FieldCode"))).ToArray())
+    End Sub
+
     Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
