@@ -358,7 +358,6 @@ Partial Public Class DataCommon
 
             cnOpen()
 
-            ' The connection is opened here but not closed by this method.
             oCmd.Connection = Me.Conn
 
             oAdp = GetDataAdapter(oCmd)
@@ -370,6 +369,7 @@ Partial Public Class DataCommon
         Finally
             If oCmd IsNot Nothing Then oCmd.Dispose()
             oCmd = Nothing
+            cnClose()
         End Try
 
     End Function
