@@ -183,4 +183,77 @@ Public Class BrivoToTests
         Assert.Equal(1500D, CDec(spl.Rows(0)("MOFAmount")))
     End Sub
 
+    ' Issue 62: a loan whose charges, penal and interest outstanding are each below the row's amount but
+    ' together above it. The heads take the amount in order (charges 600, penal 500, interest the 400 left)
+    ' and principal gets 0, not the negative rest of 1500 - 1800.
+    Private Const SplitFileID As Integer = 6201
+    Private Shared dblSplitLoan As Double
+
+    <Fact>
+    Public Sub ALoanRowsSplitStaysWithinItsAmount()
+        Client.Run(AddressOf SplitFileScenario)
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), "brivoto" & Guid.NewGuid().ToString("N"))
+        My.Computer.FileSystem.CopyDirectory(Path.Combine(Site, "src"), Path.Combine(sDir, "src"))
+        File.Copy(Path.Combine(Site, "serve.sh"), Path.Combine(sDir, "serve.sh"))
+        Dim sConn As String = Path.Combine(sDir, "src", "cbsdbconn.txt")
+        File.WriteAllBytes(sConn, Text.Encoding.Unicode.GetBytes("Server=127.0.0.1," & If(Environment.GetEnvironmentVariable("SQLSERVER_PORT"), "1433") & ";database=cbs;User ID=cbsuser;Password= cbs#2026;Pooling=True;Max Pool Size=200;Application Name=iCBSNET"))
+        Call New Solroza.General.clsFunctions().EncryptFile(sConn)
+        Dim config As XDocument = XDocument.Load(Path.Combine(sDir, "src", "Web.config"))
+        config.Root.Element("appSettings").Add(<add key="RTGSBranchCode" value=<%= Br %>/>, <add key="RTGSPoolAc" value=<%= PoolHead %>/>)
+        config.Save(Path.Combine(sDir, "src", "Web.config"))
+        Try
+            Serve(Path.Combine(sDir, "serve.sh"), Sub(wc, sBase, sWsdl)
+                                                      wc.Headers("Content-Type") = "text/xml; charset=utf-8"
+                                                      wc.Headers("SOAPAction") = """http://tempuri.org/PostInwardFile"""
+                                                      Dim sBody As String = wc.UploadString(sBase, "<?xml version=""1.0"" encoding=""utf-8""?><soap:Envelope xmlns:soap=""http://schemas.xmlsoap.org/soap/envelope/""><soap:Body><PostInwardFile xmlns=""http://tempuri.org/""><pFileID>" & SplitFileID & "</pFileID><rpTDBatchNo>0</rpTDBatchNo></PostInwardFile></soap:Body></soap:Envelope>")
+                                                      Assert.Equal("true", XElement.Parse(sBody).Descendants("{http://tempuri.org/}PostInwardFileResult").Single().Value)
+                                                  End Sub)
+        Finally
+            Directory.Delete(sDir, True)
+        End Try
+        Client.Run(AddressOf SplitPostedScenario)
+    End Sub
+
+    ' The loan (debit interest indicator 2, so the heads are split) with its dues, and the file's one row to it.
+    Private Shared Sub SplitFileScenario()
+        CreatePostingProcedures()
+        CopyBranch(Br, "J28 BRANCH", "J28")
+        OpenHead(InHead, "RTGS INWARD", Br)
+        OpenHead(PoolHead, "RTGS POOL", Br)
+        Dim inr As New bCurrency
+        Assert.True(inr.GetRecord("INR"))
+        If inr.RTGSInAcNo <> CLng(InHead) Then
+            inr.RTGSInAcNo = CLng(InHead)
+            Assert.True(inr.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End If
+        Dim ac As New bAccounts
+        ac.NewAccountInitialise()
+        Dim last As Long = ac.GetLastAccountNo(Br, 50)
+        ac.AcNo = If(last = 0, Br * 1000000000L + 50 * 1000000L + 1, last + 1)
+        ac.BranchCode = Br : ac.AcType = 50 : ac.CurrencyCode = "INR" : ac.BaseType = ac.gBaseTypeByAcType(50, "INR")
+        ac.CustomerNumber = NewCustomer(Br, "RAVI MEHTA") : ac.Name = "RAVI MEHTA" : ac.AccountMaster.InterestIndDr = 2
+        ac.OpeningDate = WorkingDate : ac.OperatorID = 1 : ac.Authorised = 1 : ac.BalanceVisibleLevel = "0" : ac.ProcessOver = 1
+        Assert.True(ac.SaveGeneralDetails(EnumClass.AcAddEditEnum.Add), ac.ErrorStr)
+        ac.StatisticsCodes.Acno = ac.AcNo : ac.StatisticsCodes.BranchCode = Br
+        Assert.True(ac.SaveStatCodes(EnumClass.AcAddEditEnum.Add))
+        dblSplitLoan = ac.AcNo
+        Assert.True(New bLoanDetails With {.Acno = dblSplitLoan, .BranchCode = Br, .Principle = 18000D, .NumberOfInst = 12, .InstFrequency = 1,
+            .InstallmentType = 1, .InstalmentAmount = 1500D, .FirstInstDate = #1/14/2027#, .NextInstDate = #1/14/2027#,
+            .LoanMaturityDate = #12/14/2027#, .DueCharges = 600D, .DuePenal = 500D, .DueInterest = 700D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim db As New Db
+        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0")
+        Dim r As DataRow = dt.NewRow()
+        r("FileID") = SplitFileID : r("FileBatchId") = "B" & SplitFileID : r("TrnRefNo") = "UTR" & Now.ToString("HHmmssfff") & "L"
+        r("Acno") = dblSplitLoan.ToString() : r("UpdAcNo") = dblSplitLoan : r("Name") = "RAVI MEHTA" : r("Amount") = 1500D
+        r("SenderIFSC") = "J14B0000001" : r("SenderName") = "KIRAN TRADERS" : r("VoucherPosted") = 0
+        dt.Rows.Add(r)
+        db.Save(dt)
+    End Sub
+
+    Private Shared Sub SplitPostedScenario()
+        Dim spl As DataTable = New Db().Table("SELECT t.MOFParticulars FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblSplitLoan)
+        Assert.Equal(1, spl.Rows.Count)
+        Assert.Equal({600D, 500D, 400D, 0D}, CStr(spl.Rows(0)("MOFParticulars")).Split("|"c).Skip(5).Take(4).Select(Function(v) CDec(v)).ToArray())
+    End Sub
+
 End Class
