@@ -52,4 +52,34 @@ Public Class DBConnTests
         End Try
     End Sub
 
+    ' A file saved with the Oracle option is read back as Oracle, its server in the server box, so a re-save
+    ' keeps the Oracle form (the connection fails here: the save is answered Yes).
+    <Fact>
+    Public Sub AnOracleFileIsReadBackAsOracle()
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sDir)
+        Dim sWasDir As String = Directory.GetCurrentDirectory()
+        Directory.SetCurrentDirectory(sDir)
+        Try
+            Using frm As New DBConn.frmDBConn
+                frm.Show()
+                AnswerDialogs(frm)
+                Field(Of CheckBox)(frm, "chkOracle").Checked = True
+                Field(Of TextBox)(frm, "txtServerName").Text = "ORCL"
+                Field(Of TextBox)(frm, "txtUserID").Text = "cbsuser"
+                Field(Of Button)(frm, "btnSave").PerformClick()
+
+                Dim cmb As ComboBox = Field(Of ComboBox)(frm, "cmbProd")
+                cmb.SelectedIndex = 1
+                Assert.False(Field(Of CheckBox)(frm, "chkOracle").Checked)
+                cmb.SelectedIndex = 0
+                Assert.True(Field(Of CheckBox)(frm, "chkOracle").Checked)
+                Assert.Equal("ORCL", Field(Of TextBox)(frm, "txtServerName").Text)
+                Assert.Equal("cbsuser", Field(Of TextBox)(frm, "txtUserID").Text)
+            End Using
+        Finally
+            Directory.SetCurrentDirectory(sWasDir)
+        End Try
+    End Sub
+
 End Class
