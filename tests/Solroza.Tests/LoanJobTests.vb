@@ -4,7 +4,8 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J19 loans, run as the client runs it on the SQL Server stand-in with the database folder's
 ' starting data (loan type 50 of base type 5): a borrower with an SB account and a term loan of 100000
-' sanctioned for 12 monthly instalments (the schedule the code computes read back); the loan passed,
+' sanctioned for 12 monthly instalments (the schedule the code computes read back), the same with no
+' instalments refused; the loan passed,
 ' its limit of 100000 entered and passed, its disbursement scheduled and paid out to the SB account by
 ' the code's disbursement voucher (transfer) within that drawing power, recorded on the schedule so a
 ' second call pays nothing; the first EMI repaid from SB,
@@ -42,6 +43,13 @@ Public Class LoanJobTests
             .LoanMaturityDate = WorkingDate.AddMonths(12)}
         Assert.True(ld.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(ld.IsValidNewRepaySchd(), ld.ErrorStr)
+        ' The same sanction with no instalments is refused by the account's loan check with its message.
+        Dim noInst As New bAccounts
+        Assert.True(noInst.GetRecord(loan))
+        noInst.LoanDetails.Principle = 100000D : noInst.LoanDetails.InstFrequency = 30 : noInst.LoanDetails.NumberOfInst = 0
+        Dim perInst As Decimal
+        Assert.False(noInst.IsValidLoanDetails(perInst))
+        Assert.Equal(noInst.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0082") & "|", noInst.ErrorStr)
         For i As Integer = 1 To 12
             ld.MyLoanRepaymentSchColl.NewLoanRepaymentSch()
             With ld.MyLoanRepaymentSchColl.MyLoanRepaymentSch
