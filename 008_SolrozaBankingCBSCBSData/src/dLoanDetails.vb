@@ -284,7 +284,7 @@ Public Class dLoanDetails
                                     decDueInterest = decDueInterest + decDueInstLast - decFirstInstAmt
                                     decDueInstLast = decFirstInstAmt
                                 End If
-                                If decDueInstLast > decTempDue Then
+                                If decDueInstLast < decTempDue Then
                                     decTempDue = decDueInstLast
                                 End If
                             End If
@@ -395,7 +395,7 @@ recalculate:
                             decNetIntDue = decDueInterest - decRecInterest
                             decNetChgDue = decDueCharges - decRecCharges
                             decNetPnlDue = decDuePenal - decRecPenal
-                            decLoanOverDueAmt = mOneMonthBefDueAmount - decTempRec
+                            If decLoanOverDueAmt <> 0 Then decLoanOverDueAmt = mOneMonthBefDueAmount - decTempRec
 
                             ' Paid instalments are derived from the gap between due and recovered,
                             ' in whole instalments. Example: DueInstalment 10, due 50000,
@@ -430,8 +430,8 @@ recalculate:
                             TnsDr = decrsBalance
 
 
-                            ' Only a negative overdue is clamped here. The value itself comes from
-                            ' the plain due-minus-recovered difference just above.
+                            ' Only a negative overdue is clamped here. Unless zeroed earlier, the
+                            ' value comes from the due-minus-recovered difference just above.
                             If decLoanOverDueAmt < 0 Then
                                 decLoanOverDueAmt = 0
                             End If
