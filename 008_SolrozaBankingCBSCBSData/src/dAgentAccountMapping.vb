@@ -110,6 +110,9 @@ Public Class dAgentAccountMapping
                      & " And A.CustomerNumber = C.Code " _
                      & " And IsNull(AAM.Status,0) <> 9 "
             End If
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             GetAgentExistAccount = OpenDataTable(sSQL, dt, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
@@ -125,6 +128,9 @@ Public Class dAgentAccountMapping
             sSQL = " Delete From AgentAccountMapping " _
                      & " Where " & GetIsNullForSQL() & "(Status,0) = 0 " _
                      & " And AgentId = " & iAgentId
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             DeleteRecordForAgent = ExecuteQuery(sSQL) <> 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
@@ -140,6 +146,9 @@ Public Class dAgentAccountMapping
             sSQL = " Select Distinct AAM.AgentId, DA.AgentName " _
                  & " From AgentAccountMapping AAM, DailyAgent DA " _
                  & " Where AAM.AgentId = DA.Code "
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             GetGridForAuthorisation = OpenDataTable(sSQL, dt, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
@@ -179,6 +188,9 @@ Public Class dAgentAccountMapping
                      & " And IsNull(AAM.Status,0) <> 9 " _
                      & " And IsNull(AAM.AuthorisedStatus,0) = 0 "
             End If
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             GetAgentExistAccountForAuthorise = OpenDataTable(sSQL, dt, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
@@ -196,6 +208,9 @@ Public Class dAgentAccountMapping
                  & " Where AgentId = " & iAgentId _
                  & " And " & GetIsNullForSQL() & "(Status,0) <> 9" _
                  & " And " & GetIsNullForSQL() & "(AuthorisedStatus,0) = 0 "
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             AuthorisRecordForAgent = ExecuteQuery(sSQL) <> 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
@@ -213,6 +228,9 @@ Public Class dAgentAccountMapping
                  & " Where AgentId = " & iAgentId _
                  & " And " & GetIsNullForSQL() & "(Status,0) <> 9" _
                  & " And " & GetIsNullForSQL() & "(AuthorisedStatus,0) = 0 "
+            If pCondition.Trim.Length > 0 Then
+                sSQL = sSQL & pCondition
+            End If
             RejectRecordForAgent = ExecuteQuery(sSQL) <> 0
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTableStructure", gModuleName)
