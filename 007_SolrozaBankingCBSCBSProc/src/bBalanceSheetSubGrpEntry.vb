@@ -238,14 +238,14 @@ Public Class bBalanceSheetSubGrpEntry
             ' columns FillRs writes to.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(Me.GroupID, Me.SubGroupCode)
+                rsMain = ds.GetRecord(Me.GroupID, Me.SubGroupCode, "")
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim NewRow As DataRow
-                ' FillRs writes row 0, so this new row is the one filled only when the loaded
-                ' table was empty.
+                ' FillRs writes row 0, so this new row is placed first and any loaded row
+                ' is left as it was.
                 NewRow = rsMain.NewRow
-                rsMain.Rows.Add(NewRow)
+                rsMain.Rows.InsertAt(NewRow, 0)
             End If
             FillRs()
             bStatus = ds.InsertUpdateRecord(rsMain)
