@@ -192,6 +192,7 @@ Public Class bBalanceSheetSubGroupMst
                 GetRecord(GroupID, SubGroupCode)
             End If
             If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 DR = rsMain.NewRow
                 rsMain.Rows.Add(DR)
             End If
