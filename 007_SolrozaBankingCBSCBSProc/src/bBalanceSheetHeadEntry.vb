@@ -115,8 +115,7 @@ Public Class bBalanceSheetHeadEntry
 
     ''' <summary>
     ''' Loads the current Code only when no table is held yet. In NewRecord mode a blank row is
-    ''' appended, but FillRs fills row 0, so the added row gets the properties only when the table
-    ''' was empty. Update mode needs a loaded row.
+    ''' placed first, where FillRs writes the properties. Update mode needs a loaded row.
     ''' </summary>
     Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim dData As dBalanceSheetHeadEntry
@@ -131,7 +130,7 @@ Public Class bBalanceSheetHeadEntry
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dr As DataRow
                 dr = rsMain.NewRow()
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
             Call FillRs()
             InsertUpdateRecord = dData.InsertUpdateRecord(rsMain)
