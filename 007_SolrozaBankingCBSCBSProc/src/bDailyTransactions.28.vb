@@ -279,18 +279,18 @@ Partial Public Class bDailyTransactions
                     decPenal3 = 0
                     decPrincipal3 = PayAmt
                 Else
-                    ' Each head is capped only when it alone exceeds PayAmt. Principal is what
-                    ' remains after charges, penal and interest, and is not clamped. Example:
+                    ' Each head is capped at what the heads before it leave of PayAmt. Principal
+                    ' is what remains after charges, penal and interest. Example:
                     ' PayAmt 100 with outstanding charges 10, penal 20, interest 30 gives
                     ' principal 40.
                     If decCharges3 > PayAmt Then decCharges3 = PayAmt
                     vsCharges2 = TotDueCharges - TotRecCharges3 - decCharges3
-                    If decPenal3 > PayAmt Then
+                    If decPenal3 > PayAmt - decCharges3 Then
                         decPenal3 = PayAmt - decCharges3
                         If decPenal3 < 0 Then decPenal3 = 0
                     End If
                     vsPenal2 = TotDuePenal - TotRecPenal3 - decPenal3
-                    If decInterest3 > PayAmt Then
+                    If decInterest3 > PayAmt - (decCharges3 + decPenal3) Then
                         decInterest3 = PayAmt - (decCharges3 + decPenal3)
                         If decInterest3 < 0 Then decInterest3 = 0
                     End If
