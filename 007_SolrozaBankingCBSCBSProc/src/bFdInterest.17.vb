@@ -247,21 +247,21 @@ Partial Public Class bFDInterest
                         Principal = pAmount
                     Else
                         ' Charges come first and are capped at the amount. Penal and interest are
-                        ' cut back only when they exceed the whole amount, and then to what the
-                        ' earlier parts leave. Principal is the remainder; for example, 1000
+                        ' cut back to what the earlier parts leave when they exceed it. Principal is
+                        ' the remainder; for example, 1000
                         ' against 50 charges, 20 penal and 300 interest leaves 630 principal.
                         If Charges > pAmount Then
                             Charges = pAmount
                         End If
                         DueCharges = (DueCharges - RecCharges) - Charges
-                        If Penal > pAmount Then
+                        If Penal > pAmount - Charges Then
                             Penal = pAmount - Charges
                             If Penal < 0 Then
                                 Penal = 0
                             End If
                         End If
                         DuePenal = (DuePenal - RecPenal) - Penal
-                        If Interest > pAmount Then
+                        If Interest > pAmount - (Charges + Penal) Then
                             Interest = pAmount - (Charges + Penal)
                             If Interest < 0 Then
                                 Interest = 0
@@ -276,14 +276,14 @@ Partial Public Class bFDInterest
                         Charges = pAmount
                     End If
                     DueCharges = (DueCharges - RecCharges) - Charges
-                    If Penal > pAmount Then
+                    If Penal > pAmount - Charges Then
                         Penal = pAmount - Charges
                         If Penal < 0 Then
                             Penal = 0
                         End If
                     End If
                     DuePenal = (DuePenal - RecPenal) - Penal
-                    If Interest > pAmount Then
+                    If Interest > pAmount - (Charges + Penal) Then
                         Interest = pAmount - (Charges + Penal)
                         If Interest < 0 Then
                             Interest = 0
