@@ -439,17 +439,15 @@ Partial Public Class bDepositBooking
                 End If
 
                 mDueSilentCharges = mCharges - mRecCharges - mVsCharges
-                ' The penalty is reduced only when it alone exceeds the payment, and then to what
-                ' is left after charges.
-                If mVsPenal > mAmount Then
+                ' The penalty is reduced to what is left after charges when it exceeds that.
+                If mVsPenal > mAmount - mVsCharges Then
                     mVsPenal = mAmount - mVsCharges
                     If mVsPenal < 0 Then mVsPenal = 0
                 End If
                 mDueSilentPenal = mPenal - mRecPenal - mVsPenal
 
-                ' Interest is likewise cut back only when it alone exceeds the payment, to what
-                ' remains after charges and penalty.
-                If mVsInterest > mAmount Then
+                ' Interest is likewise cut back to what remains after charges and penalty.
+                If mVsInterest > mAmount - (mVsCharges + mVsPenal) Then
                     mVsInterest = mAmount - (mVsCharges + mVsPenal)
                     If mVsInterest < 0 Then mVsInterest = 0
                 End If
