@@ -193,14 +193,14 @@ Partial Public Class bStandingInstruction
                     If decDueNetChg > mAmount Then decDueNetChg = mAmount
                     decDueTotal = decDueChg - decRecChg - decDueNetChg
                     'If amount is less than net penal, then net principal becomes null
-                    If decDueNetPen > mAmount Then
+                    If decDueNetPen > mAmount - decDueNetChg Then
                         decDueNetPen = mAmount - decDueNetChg
                         If decDueNetPen < 0 Then decDueNetPen = 0
                     End If
                     decDueTotal = decDuePen - decRecPen - decDueNetPen
 
                     'If amount is less than net interest, then net principal becomes null
-                    If decDueNetInt > mAmount Then
+                    If decDueNetInt > mAmount - (decDueNetChg + decDueNetPen) Then
                         decDueNetInt = mAmount - (decDueNetChg + decDueNetPen)
                         If decDueNetInt < 0 Then decDueNetInt = 0
                     End If
