@@ -66,7 +66,7 @@ Public Class BillsJobTests
                 .commpaidplac = IncomeHead, .postagepaidplac = IncomeHead, .miscpaidplac = IncomeHead, .interestrecplac = IncomeHead,
                 .odintrecvplac = IncomeHead, .chqreturnchrgplac = IncomeHead, .rebateexpplac = IncomeHead, .IntReceivable = IncomeHead,
                 .marginglac = BillsHead, .discountglac = BillsHead, .purchaseglac = BillsHead, .obcadvglac = BillsHead, .GlNo = BillsHead,
-                .BCPOIssueGLAc = BillsHead, .SelfBrAdvGLAc = BillsHead, .SelfBrDDIssueGLAc = BillsHead}
+                .BCPOIssueGLAc = BillsHead, .SelfBrAdvGLAc = BillsHead, .SelfBrDDIssueGLAc = BillsHead, .OthBankDDIssueGLAc = BillsHead}
             Assert.True(control.IsValid(), control.ErrorStr)
             Assert.True(control.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.True(control.GetRecForBaseAndCallingCode(base, calling))
