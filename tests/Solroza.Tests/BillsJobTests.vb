@@ -76,6 +76,38 @@ Public Class BillsJobTests
     End Function
 
     <Fact>
+    Public Sub ABillsControlWithAMissingAccountIsRefused()
+        Client.Run(AddressOf RefusedControlScenario)
+    End Sub
+
+    ' An ICC control (base type 7) whose other-bank draft issue account is no account of the bank is
+    ' refused with that account's message.
+    Private Shared Sub RefusedControlScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        OpenHead(BillsHead, "J22 BILLS FOR COLLECTION", Br)
+        Dim control As New bBillsControl With {.Description = "J22D BILLS", .callingCode = "J22D", .BaseType = 7, .Controltype = 1,
+            .commincomeplac = IncomeHead, .postageincomeplac = IncomeHead, .miscincomeplac = IncomeHead, .negochgplac = IncomeHead,
+            .GlNo = BillsHead, .BCPOIssueGLAc = BillsHead, .SelfBrAdvGLAc = BillsHead, .SelfBrDDIssueGLAc = BillsHead,
+            .OthBankDDIssueGLAc = 9999001002299}
+        Assert.False(control.IsValid())
+        Assert.Equal(control.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0073") & "|", control.ErrorStr)
+    End Sub
+
+    <Fact>
+    Public Sub ABranchsBillsControlWithoutItsBillsControlIsRefused()
+        Client.Run(AddressOf RefusedBranchControlScenario)
+    End Sub
+
+    ' A branch's control for a calling code that no bills control has.
+    Private Shared Sub RefusedBranchControlScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim branch As New bBillsControlBranch With {.BranchCode = Br, .Code = 1, .BaseType = 3, .callingCode = "J22NONE", .lastrunningNo = 1}
+        Assert.False(branch.IsValid())
+        Assert.Equal(branch.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0076") & "|", branch.ErrorStr)
+    End Sub
+
+    <Fact>
     Public Sub OutwardBillsAreLodgedForCollection()
         Client.Run(AddressOf ObcScenario)
     End Sub
