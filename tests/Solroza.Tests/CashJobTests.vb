@@ -107,6 +107,44 @@ Public Class CashJobTests
         Assert.StartsWith(String.Format(refuse.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "4700.00") & "|", refuse.ErrorStr)
     End Sub
 
+    ' With teller vouchers kept (bank parameters), the teller takes a cash deposit (option 1) in the
+    ' currency the branch names as base for other-currency deposits. Both settings are put back after.
+    <Fact>
+    Public Sub ADepositInTheBranchBaseCurrencyIsTakenWhenTellerVouchersAreKept()
+        Client.Run(AddressOf BaseCurrencyDepositScenario)
+    End Sub
+
+    Private Shared Sub BaseCurrencyDepositScenario()
+        CreatePostingProcedures()
+        SetPassingLimit(9, 100000D)
+        Dim terminal As Short
+        Dim teller As Integer = OpenTeller("j08cash", terminal)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Dim bank As New bBankParameters
+        Assert.True(bank.GetRecord())
+        Dim tellerVoucher As Short = bank.TellerGLAcEntryReqd
+        bank.TellerGLAcEntryReqd = 1
+        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(1001))
+        Dim baseCcy As String = branch.BaseCCyForOthCCy
+        branch.BaseCCyForOthCCy = "INR"
+        Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Try
+            Dim drawer As New bCashier With {.UserId = teller, .TellerCurrency = "INR"}
+            Assert.True(drawer.IsValidCashier(1001, terminal, EnumClass.TransTypeEnum.CashDepositToOtherCurrency, False, "INR"), drawer.ErrorStr)
+        Finally
+            bank = New bBankParameters
+            Assert.True(bank.GetRecord())
+            bank.TellerGLAcEntryReqd = tellerVoucher
+            Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            branch = New bBranchMaster
+            Assert.True(branch.GetRecord(1001))
+            branch.BaseCCyForOthCCy = baseCcy
+            Assert.True(branch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End Try
+    End Sub
+
     ' The officer's cash withdrawal voucher on the account, with the customer's token.
     Private Shared Function Withdrawal(ByVal acno As Double, ByVal amount As Decimal, ByVal teller As Integer, ByVal token As String) As bDailyTransactions
         Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = WorkingDate,
