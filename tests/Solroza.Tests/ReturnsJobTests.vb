@@ -104,6 +104,33 @@ Public Class ReturnsJobTests
         Assert.Equal(missing.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0551"), missing.ErrorStr)
     End Sub
 
+    ' The budget screen shows a head's proposal for 2027, and the next year's proposal is added from
+    ' it: the shown one stays as it was and the new one is saved beside it.
+    <Fact>
+    Public Sub AProposalAddedAfterOneIsShownLeavesTheShownOneAsItWas()
+        Client.Run(AddressOf ProposalScenario)
+    End Sub
+
+    Private Shared Sub ProposalScenario()
+        Dim head As New bBudgetMaster With {.BudgetName = "POSTAGE", .Opr = 1, .EntryDate = #12/14/2026#}
+        Dim headId As Integer = head.GetNextAutoNo()
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim prop As New bBudgetPraposal With {.BranchCode = 1001, .BudgetYear = 2027, .BudgetId = headId,
+                                              .CurrYearApprovedBudget = 90000, .Opr = 1, .EntryDate = #12/14/2026#}
+        prop.BudgetDetailId = prop.GetNextAutoNo()
+        Assert.True(prop.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim screen As New bBudgetPraposal
+        Assert.True(screen.GetRecord(2027, 1001, headId))
+        screen.BudgetDetailId = screen.GetNextAutoNo() : screen.BudgetYear = 2028 : screen.CurrYearApprovedBudget = 95000
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim shown As New bBudgetPraposal, added As New bBudgetPraposal
+        Assert.True(shown.GetRecord(2027, 1001, headId))
+        Assert.Equal(90000.0, shown.CurrYearApprovedBudget)
+        Assert.True(added.GetRecord(2028, 1001, headId))
+        Assert.Equal(95000.0, added.CurrYearApprovedBudget)
+    End Sub
+
     <Fact>
     Public Sub ACMSAgentAndPickupPointArePassedAndTheirDailyCollectionsEnteredAndAuthorised()
         Client.Run(AddressOf CollectionScenario)
