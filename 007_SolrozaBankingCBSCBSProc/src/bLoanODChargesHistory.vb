@@ -315,8 +315,8 @@ Public Class bLoanODChargesHistory
     End Sub
 
     ''' <summary>
-    ''' Returns True only when the voucher passes IsValid and is saved. Otherwise it raises
-    ''' ErrorProcess and appends the voucher's ErrorStr.
+    ''' Returns True only when the voucher passes IsValid and is saved. Otherwise it appends the
+    ''' voucher's ErrorStr and raises ErrorProcess with it.
     ''' </summary>
     Private Function sSaveDailyTrn(ByVal pnDTAmount As Decimal, ByVal pnDTCrDr As Byte,
                                       ByVal psParticular As String, ByVal pnAcno As Double, ByVal pnTrnType As Int16, ByVal pnBrCode As Integer, ByVal pVoucherType As VoucherTypesEnum) As Boolean
@@ -352,13 +352,13 @@ Public Class bLoanODChargesHistory
                         lngTDBatchid = .TDBatchNumber
                         sSaveDailyTrn = True
                     Else
-                        RaiseEvent ErrorProcess(ErrorStr)
                         ErrorStr = ErrorStr & .ErrorStr
+                        RaiseEvent ErrorProcess(ErrorStr)
                         Exit Function
                     End If
                 Else
-                    RaiseEvent ErrorProcess(ErrorStr)
                     ErrorStr = ErrorStr & .ErrorStr
+                    RaiseEvent ErrorProcess(ErrorStr)
                 End If
             End With
         Catch ex As Exception
