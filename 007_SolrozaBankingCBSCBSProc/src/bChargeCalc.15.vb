@@ -64,7 +64,7 @@ Partial Public Class bChargeCalc
                 ' Only the first matching charge row is used. PLAcNo is also handed back to
                 ' the caller through pPLAcno.
                 vPatternNo = dtChg.Rows(0)("PatternNo")
-                pPLAcno = dtChg.Rows(0)("PLAcNo")
+                pPLAcno = If(IsDBNull(dtChg.Rows(0)("PLAcNo")), 0, dtChg.Rows(0)("PLAcNo"))
                 dtSlabs = obj.GetPatSubPatSlabs(vPatternNo, pSubPatNo)
                 ' Only the first type-rule row is read, so ApplyAmtType and BaseType must be
                 ' non-null there or CShort throws and the error is wrapped by LANVOVEXError.
