@@ -86,10 +86,10 @@ Partial Public Class bChargeCalc
                                             'Charges Calculated Above or Before Tax
                                             ''30.06.2013 For Bug ID 10225
                                             If pDefChg_CommAmt > 0 AndAlso HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request IsNot Nothing AndAlso (HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 Or HttpContext.Current.Request("IsDel") > 0) Then
-                                                ' Two-step form, e.g. 110 at 10%: first 11, then
-                                                ' (110 - 11) * 10 / 100 = 9.90.
-                                                lTotalTaxAmt = (pInOutComm_Chg * lPercentage) / 100
-                                                lTotalTaxAmt = ((pInOutComm_Chg - lTotalTaxAmt) * lPercentage) / 100
+                                                ' The charge is taken back out of the gross, e.g.
+                                                ' 110 at 10%: 110 * 100 / 110 = 100, then 10.
+                                                lTotalTaxAmt = (pInOutComm_Chg * 100) / (100 + lPercentage)
+                                                lTotalTaxAmt = (lTotalTaxAmt * lPercentage) / 100
                                             Else
                                                 ' Tax above the charge, e.g. 100 at 10% gives 10.
                                                 lTotalTaxAmt = (pInOutComm_Chg * lPercentage) / 100
