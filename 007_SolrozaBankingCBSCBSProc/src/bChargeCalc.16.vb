@@ -94,11 +94,10 @@ Partial Public Class bChargeCalc
 				lNoOfUnit = lNoOfUnit - IIf(IsDBNull(lDTSlab.Rows(0).Item("Free")) = True, 0, lDTSlab.Rows(0).Item("Free"))
 			End If
 
-			' A per-unit charge resets the units to the whole amount, ignoring blocks and free
-			' units. A percentage or block charge below then replaces this amount.
+			' A per-unit charge is taken on the whole amount, ignoring blocks and free units. A
+			' percentage or block charge below then replaces this amount.
 			If lDTSlab.Rows(0).Item("PerUnitCharge") > 0 Then
-				lNoOfUnit = lDepPreMatAmt
-				lTotCommAmt = lNoOfUnit * IIf(IsDBNull(lDTSlab.Rows(0).Item("PerUnitCharge")) = True, 0, lDTSlab.Rows(0).Item("PerUnitCharge"))
+				lTotCommAmt = lDepPreMatAmt * IIf(IsDBNull(lDTSlab.Rows(0).Item("PerUnitCharge")) = True, 0, lDTSlab.Rows(0).Item("PerUnitCharge"))
 			End If
 
 			' When the free units cover the amount, the fixed amount and the limits are not
@@ -273,8 +272,7 @@ Partial Public Class bChargeCalc
 						End If
 
 						If Row_Renamed.Item("PerUnitCharge") > 0 Then
-							lNoOfUnit = lBlockValue
-							lTotCommAmt = lNoOfUnit * IIf(IsDBNull(Row_Renamed.Item("PerUnitCharge")) = True, 0, Row_Renamed.Item("PerUnitCharge"))
+							lTotCommAmt = lBlockValue * IIf(IsDBNull(Row_Renamed.Item("PerUnitCharge")) = True, 0, Row_Renamed.Item("PerUnitCharge"))
 						End If
 
 						If lNoOfUnit > 0 Then
