@@ -95,6 +95,40 @@ Public Class ChargesJobTests
         Assert.Equal(50D, waived.Percentage)
     End Sub
 
+    ' A slab that charges per unit and by block alike (1 a leaf; 5 a block of 10 leaves, none free): a
+    ' book of 25 leaves takes the block charge on its 3 blocks, 15, not on the 25 leaves themselves.
+    <Fact>
+    Public Sub ABlockChargeIsTakenOnBlocksWhereTheSlabAlsoChargesPerUnit()
+        Client.Run(AddressOf BlockScenario)
+    End Sub
+
+    Private Shared Sub BlockScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        ChequeBookCharge()
+        Dim sp As New bChargesSubPattern
+        If Not sp.GetRecord(Pattern, "2") Then
+            sp = New bChargesSubPattern With {.PatternNo = Pattern, .SubPatternNo = "2", .Description = "J23 CHEQUE BOOK BY BLOCK",
+                .ApplyAmtType = 6, .Operator1 = 1}
+            Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+            Dim slab As New bChargesSubPatternSlab
+            Dim slabs As DataTable = slab.GetEmptySlab()
+            Dim row As DataRow = slabs.NewRow()
+            row("PatternNo") = Pattern : row("SubPatternNo") = "2" : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = 0 : row("SlabTo") = 1000000D : row("Fixed") = 0 : row("Flat") = 0 : row("Free") = 0
+            row("PerUnitCharge") = 1D : row("BlockNo") = 10 : row("BlockCharge") = 5D : row("Percentage") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            slabs.Rows.Add(row)
+            Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+        End If
+        Dim sb As Double = OpenAccountAt(Br, "J23 CUSTOMER BY BLOCK")
+        Dim tax As Decimal, info As String = "", vinfo As String = "", msg As String = ""
+        Dim charge As Decimal = New bChequeBookStockTrnBr().getChequeBookIssueChgs(sb, 25, 0, Pattern, "2", tax, info, vinfo, 1, 25, msg)
+        Assert.True(msg = "", msg)
+        Assert.Equal(15D, charge)
+        Assert.Equal(0D, tax)
+    End Sub
+
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
     ' the tax pattern above the charge; the charge set for SB accounts of the branch's grade. Once.
     Friend Shared Sub ChequeBookCharge()
