@@ -105,6 +105,9 @@ Public Class CashJobTests
         Dim refuse As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.False(refuse.PassTrn(1001, over.TrnAuto, EnumClass.AuthoIDEnum.Authorisation1))
         Assert.StartsWith(String.Format(refuse.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0312"), "4700.00") & "|", refuse.ErrorStr)
+
+        ' A reject of a cashier entry that is not on the day's file does nothing and says so.
+        Assert.False(New bCashierTransactions().Reject(1001, WorkingDate, 0, -1, 1, 3))
     End Sub
 
     ' With teller vouchers kept (bank parameters), the teller takes a cash deposit (option 1) in the
