@@ -116,13 +116,14 @@ Partial Public Class bChargeCalcARS
 								
 								'************************
 								
-								rsBrGradeAcTypeCharges = mBrGradeAcTypeCharges.GetRecord(BrRow("BranchGrade"), AcTypeRow("Code"), ChgRow("ChargesNo"), "")
+								rsBrGradeAcTypeCharges = mBrGradeAcTypeCharges.GetRecord(mvarBrGrade, AcTypeRow("Code"), ChgRow("ChargesNo"), "")
 								
 								If mBrGradeAcTypeCharges.IsPeriodical(ChgRow("ChargesNo"), BrRow("Code")) = True Then
 								Else
 									' A charge that is not periodical for this branch skips the
 									' remaining account types of the branch, not just this
 									' account.
+									Call mChargeCalc.DropTableExist(mStrTmptable, True)
 									GoTo NxtBranchRow
 								End If
 								
