@@ -37,7 +37,7 @@ Partial Public Class bChargeCalcARS
             If IsNothing(pChgBaseType) Then
                 pNoCashDep = FindNoOfCashDeposits(pAcNo, pStartDt, pEndDt)
             Else
-                If IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+                If IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                     pNoCashDep = FindNoOfCashDeposits(pAcNo, pStartDt, pEndDt)
 
                 Else
@@ -131,7 +131,7 @@ Partial Public Class bChargeCalcARS
 
             ' For periodical runs, PrintList appends a report row. The lines after it fill the
             ' slab details into that newly appended last row, so they must run after PrintList.
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlb IsNot Nothing Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(pNoCashDep), pAmt, rsSlb("Fixed"), rsSlb("Flat"), pChg, rsSlb("PatternNo"), rsSlb("SubPatternNo"), rsSlb("Minimum"), rsSlb("Maximum"))
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("EffFrom") = rsSlb("EffFrom")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("EffTo") = rsSlb("EffTo")
@@ -186,7 +186,7 @@ Partial Public Class bChargeCalcARS
                 ' When pChgBaseType is Nothing, DBNull or 0, the withdrawals in the period are
                 ' counted. 9050 switches the basis to the total withdrawn amount, and any other
                 ' value is used as given.
-                If IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then  'If Base type is belongs to No of Trans
+                If IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then  'If Base type is belongs to No of Trans
                     pNoCashDep = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
                 ElseIf pChgBaseType = 9050 Then 'If Base type is belongs to on xx Amt of Tran i.e. Total Withdrawals
                     pNoCashDep = FindTotalCashWithdrawals(pAcNo, pStartDt, pEndDt, False)
@@ -197,7 +197,7 @@ Partial Public Class bChargeCalcARS
 
             ' The slab lookup must use the same basis chosen above. With 9050 the slab is matched
             ' on the period's total withdrawn amount, not on this transaction's amount.
-            If pChgBaseType = 9050 Then
+            If Not IsDBNull(pChgBaseType) AndAlso pChgBaseType = 9050 Then
                 pSlabNo = fFindSlabOnAmt(pNoCashDep, pEndDt, pRsSlab, True) 'We Find Slab on given amount
             Else
                 pSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
@@ -253,7 +253,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End If
 
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlb IsNot Nothing Then
 
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(pNoCashDep), pAmt, pRsSlab.Rows(0)("Fixed"), pRsSlab.Rows(0)("Flat"), pChg, pRsSlab.Rows(0)("PatternNo"), pRsSlab.Rows(0)("SubPatternNo"), pRsSlab.Rows(0)("Minimum"), pRsSlab.Rows(0)("Maximum"))
 
@@ -356,7 +356,7 @@ Partial Public Class bChargeCalcARS
                 End If
             End If
 
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlb IsNot Nothing Then
 
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(pNoCashDep), pAmt, pRsSlab.Rows(0)("Fixed"), pRsSlab.Rows(0)("Flat"), pChg, pRsSlab.Rows(0)("PatternNo"), pRsSlab.Rows(0)("SubPatternNo"), pRsSlab.Rows(0)("Minimum"), pRsSlab.Rows(0)("Maximum"))
 
