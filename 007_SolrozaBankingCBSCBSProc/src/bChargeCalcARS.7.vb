@@ -43,7 +43,7 @@ Partial Public Class bChargeCalcARS
             'only 1 day in opening day being considered as below minbal. Same is applicable for eod
             ElseIf IsNothing(pChgBaseType) Then
                 lvnNoOfDaysBelowBal = GetNoOfDaysBelowMinAmt(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvnNoOfDaysBelowBal = GetNoOfDaysBelowMinAmt(pAcNo, pStartDt, pEndDt)
             Else
                 lvnNoOfDaysBelowBal = pChgBaseType
@@ -58,7 +58,7 @@ Partial Public Class bChargeCalcARS
                 lrsTemp = pRsSlab.Rows(lsngSlabID - 1)
                 ' A positive Flat charge is final. Fixed, Free, Minimum and Maximum are not
                 ' applied to it.
-                If Not IsDBNull(lrsTemp("Flat")) And lrsTemp("Flat") > 0 Then
+                If Not IsDBNull(lrsTemp("Flat")) AndAlso lrsTemp("Flat") > 0 Then
                     lvnChargeCalc = lrsTemp("Flat")
                 Else
                     Dim lvngvnNoOfMthBelowBal1 As Double
@@ -83,7 +83,7 @@ Partial Public Class bChargeCalcARS
                     ' When Free covers the whole count, nothing is charged here and Fixed and
                     ' Minimum are not added.
                     If lvngvnNoOfMthBelowBal1 > 0 Then
-                        If IsDBNull(lrsTemp("Percentage")) Or lrsTemp("Percentage") <= 0 Then
+                        If IsDBNull(lrsTemp("Percentage")) OrElse lrsTemp("Percentage") <= 0 Then
                             If lrsTemp("BlockNo") > 0 Then
                                 lvnChargeCalc = lvngvnNoOfMthBelowBal1 * IIf(IsDBNull(lrsTemp("BlockCharge")), 0, lrsTemp("BlockCharge"))
                             End If
@@ -105,7 +105,7 @@ Partial Public Class bChargeCalcARS
 
             End If 'If lngSlabID <> -1
 
-            If IsCalForPeriodical = 1 Then 'This is for periodical calculation
+            If IsCalForPeriodical = 1 AndAlso lrsTemp IsNot Nothing Then 'This is for periodical calculation
                 'Print required fields in rs so that calling sub will print it selected fields only
                 PrintList(pAcNo, mvarAcName, mvarOpDt, lvnNoOfDaysBelowBal, pAmt, lrsTemp("Fixed"), lrsTemp("Flat"), lvnChargeCalc, lrsTemp("PatternNo"), lrsTemp("SubPatternNo"), lrsTemp("Minimum"), lrsTemp("Maximum"))
                 With rsFinalOutPut
@@ -156,7 +156,7 @@ Partial Public Class bChargeCalcARS
             'only 1 day in opening day being considered as below minbal. Same is applicable for eod
             If IsNothing(pChgBaseType) Then
                 lvngvnNoOfMthBelowBal = GetNoOfMthsBelowMinAmt(pAcNo, pStartDt, pEndDt, mwithBalLimit, pPerMonthChgReq, False, mMonthminBal, mwithBalLimit, vnClearBal)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvngvnNoOfMthBelowBal = GetNoOfMthsBelowMinAmt(pAcNo, pStartDt, pEndDt, mwithBalLimit, pPerMonthChgReq, False, mMonthminBal, mwithBalLimit, vnClearBal)
             Else
                 lvngvnNoOfMthBelowBal = pChgBaseType
@@ -182,7 +182,7 @@ Partial Public Class bChargeCalcARS
                         End If
                     Next 'lrsSlabRow
                 End If
-                If Not IsDBNull(lrsTemp("Flat")) And lrsTemp("Flat") > 0 Then
+                If Not IsDBNull(lrsTemp("Flat")) AndAlso lrsTemp("Flat") > 0 Then
                     FChGForMthsBelowMinBal = lrsTemp("Flat")
                 End If
             Else
@@ -201,7 +201,7 @@ Partial Public Class bChargeCalcARS
                 If lsngSlabID = -1 Then Exit Function
 
                 lrsTemp = pRsSlab.Rows(lsngSlabID - 1)
-                If Not IsDBNull(lrsTemp("Flat")) And lrsTemp("Flat") > 0 Then
+                If Not IsDBNull(lrsTemp("Flat")) AndAlso lrsTemp("Flat") > 0 Then
                     FChGForMthsBelowMinBal = lrsTemp("Flat")
                 Else
                     If lrsTemp("BlockNo") > 0 Then
@@ -219,7 +219,7 @@ Partial Public Class bChargeCalcARS
 
 
                     If lvngvnNoOfMthBelowBal1 > 0 Then
-                        If IsDBNull(lrsTemp("Percentage")) Or lrsTemp("Percentage") <= 0 Then
+                        If IsDBNull(lrsTemp("Percentage")) OrElse lrsTemp("Percentage") <= 0 Then
                             If lrsTemp("BlockNo") > 0 Then
                                 FChGForMthsBelowMinBal = lvngvnNoOfMthBelowBal1 * IIf(IsDBNull(lrsTemp("BlockCharge")), 0, lrsTemp("BlockCharge"))
                             End If
