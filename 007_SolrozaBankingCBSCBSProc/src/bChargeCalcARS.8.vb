@@ -71,7 +71,7 @@ Partial Public Class bChargeCalcARS
                 ' With no usable base the base is 0. In that case only a slab with Flat above zero
                 ' yields a charge, as long as Free is not negative.
                 lvarChgBaseType = 0
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarChgBaseType = 0
             Else
                 lvarChgBaseType = pChgBaseType
@@ -84,7 +84,7 @@ Partial Public Class bChargeCalcARS
 
                 'If slab is found(ie. There is a match)
 
-                If Not IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Flat")) And pRsSlab.Rows(lvarSlabLevel - 1)("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Flat")) AndAlso pRsSlab.Rows(lvarSlabLevel - 1)("Flat") > 0 Then
 
                     'If Flat value(Means Fixed Value) has given
                     lvarChg = pRsSlab.Rows(lvarSlabLevel - 1)("Flat") 'Flat charge what given
@@ -125,7 +125,7 @@ Partial Public Class bChargeCalcARS
                     If lvarChgBase > 0 Then
 
                         '''If Percentage Value Has Given
-                        If IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Percentage")) Or pRsSlab.Rows(lvarSlabLevel - 1)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Percentage")) OrElse pRsSlab.Rows(lvarSlabLevel - 1)("Percentage") <= 0 Then
                             If pRsSlab.Rows(lvarSlabLevel - 1)("BlockNo") > 0 Then
                                 ' Blocks are not rounded. With 10500 / BlockNo 1000 = 10.5 and
                                 ' Free 2, that leaves 8.5 blocks, and 8.5 × BlockCharge 50 = 425.
@@ -166,7 +166,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 ' The base is rounded to an integer only for the listing. The charge itself was
                 ' worked out on the unrounded base.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarChgBaseType), pAmt, pRsSlab.Rows(lvarSlabLevel - 1)("Fixed"), pRsSlab.Rows(lvarSlabLevel - 1)("Flat"), lvarChg, pRsSlab.Rows(lvarSlabLevel - 1)("PatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("SubPatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("Minimum"), pRsSlab.Rows(lvarSlabLevel - 1)("Maximum"))
@@ -226,7 +226,7 @@ Partial Public Class bChargeCalcARS
                 ' A supplied non-zero base skips the lookup. Nothing, DBNull and 0 all fall back
                 ' to the unused limit for pStartDt to pEndDt.
                 lvarChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
             Else
                 lvarChgBaseType = pChgBaseType
@@ -244,7 +244,7 @@ Partial Public Class bChargeCalcARS
                 lvarRsSlab = pRsSlab.Rows(lvarSlabLevel - 1)
 
                 'If Flat value(Means Fixed Value) has given
-                If Not IsDBNull(lvarRsSlab("Flat")) And lvarRsSlab("Flat") > 0 Then
+                If Not IsDBNull(lvarRsSlab("Flat")) AndAlso lvarRsSlab("Flat") > 0 Then
                     lvarChg = lvarRsSlab("Flat")
                 Else
 
@@ -278,7 +278,7 @@ Partial Public Class bChargeCalcARS
 
                         'If Percentage value has given
 
-                        If IsDBNull(lvarRsSlab("Percentage")) Or lvarRsSlab("Percentage") <= 0 Then
+                        If IsDBNull(lvarRsSlab("Percentage")) OrElse lvarRsSlab("Percentage") <= 0 Then
 
                             If lvarRsSlab("BlockNo") > 0 Then
                                 'Calculated Charge
@@ -320,7 +320,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarChgBaseType), pAmt, pRsSlab.Rows(lvarSlabLevel - 1)("Fixed"), pRsSlab.Rows(lvarSlabLevel - 1)("Flat"), lvarChg, pRsSlab.Rows(lvarSlabLevel - 1)("PatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("SubPatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("Minimum"), pRsSlab.Rows(lvarSlabLevel - 1)("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lvarRsSlab("EffFrom")
@@ -372,7 +372,7 @@ Partial Public Class bChargeCalcARS
                 ' Nothing, DBNull and 0 all trigger the count. Any other supplied value is used as
                 ' the count, even a non-whole one.
                 lvarNoOfCashWthDrl = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarNoOfCashWthDrl = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
             Else
                 lvarNoOfCashWthDrl = pChgBaseType
@@ -388,7 +388,7 @@ Partial Public Class bChargeCalcARS
                 lvarRsSlab = pRsSlab.Rows(lvarSlabLevel - 1)
 
                 'If Flat value(Means Fixed Value) has given
-                If Not IsDBNull(lvarRsSlab("Flat")) And lvarRsSlab("Flat") > 0 Then
+                If Not IsDBNull(lvarRsSlab("Flat")) AndAlso lvarRsSlab("Flat") > 0 Then
                     lvarChg = lvarRsSlab("Flat")
                 Else
 
@@ -425,7 +425,7 @@ Partial Public Class bChargeCalcARS
                     If lvarChgBase > 0 Then
 
                         'If Percentage value has given
-                        If IsDBNull(lvarRsSlab("Percentage")) Or lvarRsSlab("Percentage") <= 0 Then
+                        If IsDBNull(lvarRsSlab("Percentage")) OrElse lvarRsSlab("Percentage") <= 0 Then
 
                             'Calculated Charge
                             If lvarRsSlab("BlockNo") > 0 Then
@@ -467,7 +467,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 ' This listing reads lvarRsSlab directly instead of indexing pRsSlab again.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarNoOfCashWthDrl), pAmt, lvarRsSlab("Fixed"), lvarRsSlab("Flat"), lvarChg, lvarRsSlab("PatternNo"), lvarRsSlab("SubPatternNo"), lvarRsSlab("Minimum"), lvarRsSlab("Maximum"))
                 With rsFinalOutPut
