@@ -22,7 +22,7 @@ Partial Public Class bChargeCalcARS
 
                 ' A positive Flat amount wins outright: block, unit, percentage, Fixed and the
                 ' min/max limits are not applied to it.
-                If Not IsDBNull(rsSlab1("Flat")) And rsSlab1("Flat") > 0 Then
+                If Not IsDBNull(rsSlab1("Flat")) AndAlso rsSlab1("Flat") > 0 Then
                     vCharge = rsSlab1("Flat")
                 Else
 
@@ -52,7 +52,7 @@ Partial Public Class bChargeCalcARS
                     ' BlockNo of 0, the per-unit result is kept.
                     If vNoOfBlock > 0 Then
                         'per100 charge calcu    
-                        If IsDBNull(rsSlab1("Percentage")) Or rsSlab1("Percentage") <= 0 Then   '191125
+                        If IsDBNull(rsSlab1("Percentage")) OrElse rsSlab1("Percentage") <= 0 Then   '191125
                             If rsSlab1("BlockNo") > 0 Then        '191125
                                 vCharge = vNoOfBlock * IIf(IsDBNull(rsSlab1("BlockCharge")), 0, rsSlab1("BlockCharge"))     '191125 divided by multiply ><
                             End If
@@ -85,7 +85,7 @@ Partial Public Class bChargeCalcARS
             '17oct18 starts
             'For Periodicals this part was earlier done in FCE12
 
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsSlab1 IsNot Nothing Then
                 ' The writes below target the last row, so PrintList must add this account's row
                 ' first.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, vNoOfDays, _
@@ -99,9 +99,10 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = rsSlab1("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = rsSlab1("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = rsSlab1("Fixed")
-                    ' This is the final charge less Fixed. For example, Fixed 10 and a final
-                    ' charge of 50 give 40.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = vCharge - rsSlab1("Fixed")
+                    ' This is the final charge less Fixed where Fixed was added. For example,
+                    ' Fixed 10 and a final charge of 50 give 40.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = IIf(Not IsDBNull(rsSlab1("Flat")) AndAlso rsSlab1("Flat") > 0, _
+                        vCharge, vCharge - rsSlab1("Fixed"))
                     .Rows(.Rows.Count - 1)("MinCharges") = rsSlab1("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = rsSlab1("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = vCharge
