@@ -35,7 +35,7 @@ Partial Public Class bChargeCalcARS
 			lSlabFound = Me.fFindSlabOnAmtNew(pAmt, pEndDt, pRsSlab, True)
 			FChGForInterBranchTrnChg = 0
 			If lSlabFound <> -1 Then
-				If Not IsDBNull(pRsSlab.Rows(lSlabFound - 1).Item("Flat")) And pRsSlab.Rows(lSlabFound - 1).Item("Flat") > 0 Then
+				If Not IsDBNull(pRsSlab.Rows(lSlabFound - 1).Item("Flat")) AndAlso pRsSlab.Rows(lSlabFound - 1).Item("Flat") > 0 Then
                        FChGForInterBranchTrnChg = pRsSlab.Rows(lSlabFound - 1).Item("Flat")
 				Else
                        If pRsSlab.Rows(lSlabFound - 1).Item("BlockNo") > 0 Then
@@ -76,18 +76,19 @@ Partial Public Class bChargeCalcARS
                    Else
                        PrintList(pAcNo, mvarAcName, mvarOpDt, lChg, pAmt, pRsSlab.Rows(lSlabFound - 1).Item("Fixed"), pRsSlab.Rows(lSlabFound - 1).Item("Flat"), FChGForInterBranchTrnChg, pRsSlab.Rows(lSlabFound - 1).Item("PatternNo"), pRsSlab.Rows(lSlabFound - 1).Item("SubPatternNo"), pRsSlab.Rows(lSlabFound - 1).Item("Minimum"), pRsSlab.Rows(lSlabFound - 1).Item("Maximum"))
                    End If
+                   Dim lRptRow As DataRow = pRsSlab.Rows(If(lSlabFound = -1, 0, lSlabFound - 1))
                    With rsFinalOutPut
                        I = .Rows.Count - 1
-                       .Rows(I).Item("EffFrom") = pRsSlab.Rows(0).Item("EffFrom")
-                       .Rows(I).Item("EffTo") = pRsSlab.Rows(0).Item("EffTo")
-                       .Rows(I).Item("SlabFrom") = pRsSlab.Rows(0).Item("SlabFrom")
-                       .Rows(I).Item("SlabTo") = pRsSlab.Rows(0).Item("SlabTo")
-                       .Rows(I).Item("FlatCharge") = pRsSlab.Rows(0).Item("Flat")
-                       .Rows(I).Item("Fixed") = pRsSlab.Rows(0).Item("Fixed")
+                       .Rows(I).Item("EffFrom") = lRptRow.Item("EffFrom")
+                       .Rows(I).Item("EffTo") = lRptRow.Item("EffTo")
+                       .Rows(I).Item("SlabFrom") = lRptRow.Item("SlabFrom")
+                       .Rows(I).Item("SlabTo") = lRptRow.Item("SlabTo")
+                       .Rows(I).Item("FlatCharge") = lRptRow.Item("Flat")
+                       .Rows(I).Item("Fixed") = lRptRow.Item("Fixed")
                        ' The calculated part is the final charge without the Fixed amount.
-                       .Rows(I).Item("CalculatedCharges") = FChGForInterBranchTrnChg - pRsSlab.Rows(0).Item("Fixed")
-                       .Rows(I).Item("MinCharges") = pRsSlab.Rows(0).Item("Minimum")
-                       .Rows(I).Item("MaxCharges") = pRsSlab.Rows(0).Item("Maximum")
+                       .Rows(I).Item("CalculatedCharges") = FChGForInterBranchTrnChg - lRptRow.Item("Fixed")
+                       .Rows(I).Item("MinCharges") = lRptRow.Item("Minimum")
+                       .Rows(I).Item("MaxCharges") = lRptRow.Item("Maximum")
                        .Rows(I).Item("FinalApplChg") = FChGForInterBranchTrnChg
                    End With
                End If
@@ -122,7 +123,7 @@ Partial Public Class bChargeCalcARS
                    ' month.
                    If IsNothing(pChgBaseType) Then
                        lBase = GetNoOfMthsBelowMinAmt(pAcNo, lFromDt, lToDt, lAmt, pPerMonthChgReq, True, 0, 0, 0)
-                   ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+                   ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                        lBase = GetNoOfMthsBelowMinAmt(pAcNo, lFromDt, lToDt, lAmt, pPerMonthChgReq, True, 0, 0, 0)
                    Else
                        lBase = pChgBaseType
@@ -132,7 +133,7 @@ Partial Public Class bChargeCalcARS
                    If lBase = 0 Then
                        lChg = 0
                        lRs = pRsSlab.Rows(0)
-                       If Not IsDBNull(lRs.Item("Flat")) And lRs.Item("Flat") > 0 Then
+                       If Not IsDBNull(lRs.Item("Flat")) AndAlso lRs.Item("Flat") > 0 Then
                            lChg = lRs.Item("Flat")
                        End If
                    Else
@@ -144,10 +145,10 @@ Partial Public Class bChargeCalcARS
                            lSlabFound = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                        End If
                        If lSlabFound = -1 Then
-                           Return lChg
+                           Return FChGForMthsBelowMinBalForSingleVch
                        End If
                        lRs = pRsSlab.Rows(lSlabFound - 1)
-                       If Not IsDBNull(lRs.Item("Flat")) And lRs.Item("Flat") > 0 Then
+                       If Not IsDBNull(lRs.Item("Flat")) AndAlso lRs.Item("Flat") > 0 Then
                            lChg = lRs.Item("Flat")
                        Else
                            If lRs.Item("BlockNo") > 0 Then
@@ -162,13 +163,13 @@ Partial Public Class bChargeCalcARS
 
                            ' A per-unit charge counts the whole base, ignoring BlockNo and Free.
                            ' The percentage or block rule below can still replace it.
-                           If lRs.Item("PerUnitCharge") > 0 Then
+                           If Not IsDBNull(lRs.Item("PerUnitCharge")) AndAlso lRs.Item("PerUnitCharge") > 0 Then
                                lUnits = lBase
                                lChg = lUnits * IIf(IsDBNull(lRs.Item("PerUnitCharge")), 0, lRs.Item("PerUnitCharge"))
                            End If
 
                            If lUnits > 0 Then
-                               If IsDBNull(lRs.Item("Percentage")) Or lRs.Item("Percentage") <= 0 Then
+                               If IsDBNull(lRs.Item("Percentage")) OrElse lRs.Item("Percentage") <= 0 Then
                                    If lRs.Item("BlockNo") > 0 Then
                                        lChg = lUnits * IIf(IsDBNull(lRs.Item("BlockCharge")), 0, lRs.Item("BlockCharge"))
                                    End If
@@ -204,6 +205,7 @@ Partial Public Class bChargeCalcARS
                lChg = FChGForMthsBelowMinBalForSingleVch
                If IsCalForPeriodical = 1 Then
                    ' The report uses the base and slab row of the last month looked up.
+                   If lRs Is Nothing Then lRs = pRsSlab.Rows(0)
                    Call PrintList(pAcNo, mvarAcName, mvarOpDt, lBase, pAmt, lRs.Item("Fixed"), lRs.Item("Flat"), lChg, lRs.Item("PatternNo"), lRs.Item("SubPatternNo"), lRs.Item("Minimum"), lRs.Item("Maximum"))
                    With rsFinalOutPut
                        ' For a charge calculation the newest report row is filled; otherwise the
