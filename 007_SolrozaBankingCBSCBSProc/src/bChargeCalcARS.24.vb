@@ -52,7 +52,7 @@ Partial Public Class bChargeCalcARS
             If mSlab <> -1 Then
                 ' A positive flat charge takes precedence: Fixed, Minimum and Maximum are not
                 ' applied to it.
-                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) And pRsSlab.Rows(0)("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) AndAlso pRsSlab.Rows(0)("Flat") > 0 Then
                     FChGForAllWithdrawEntry = pRsSlab.Rows(0)("Flat")
                 Else
                     If pRsSlab.Rows(0)("BlockNo") > 0 Then
@@ -74,7 +74,7 @@ Partial Public Class bChargeCalcARS
                     End If
                     ' When nothing is chargeable, Fixed, Minimum and Maximum are all skipped.
                     If mCalcAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) Or pRsSlab.Rows(0)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) OrElse pRsSlab.Rows(0)("Percentage") <= 0 Then
                             If pRsSlab.Rows(0)("BlockNo") > 0 Then
                                 FChGForAllWithdrawEntry = mCalcAmt * IIf(IsDBNull(pRsSlab.Rows(0)("BlockCharge")), 0, pRsSlab.Rows(0)("BlockCharge"))
                             End If
