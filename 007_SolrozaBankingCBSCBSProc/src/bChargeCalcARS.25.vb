@@ -299,7 +299,7 @@ Partial Public Class bChargeCalcARS
                             ' Here the class's Supervisor property is passed as the operator.
                             ' The GL path below passes objDaily.OperatorID instead.
                             If IBEntryAllowedForUser(objDaily.CurrencyCode, objDaily.BranchCode, Supervisor, pPassingLevel, BranchMaster.BranchGrade, objDaily.AcNo) = False Then
-                                objDaily.ErrorStr = objDaily.ErrorStr & "Inter Branch Transactions Not Allowed For Login User"
+                                objDaily.ErrorStr = objDaily.ErrorStr & "Inter Branch Transactions Not Allowed For Login User" & "|"
                                 IsValidForChargesNew = False
                                 Exit Function
                             End If
@@ -359,9 +359,12 @@ Partial Public Class bChargeCalcARS
             ' Row 0 is safe to read here, since an empty result already returned above.
             If lDt.Rows(0).Item("BaseType") <> BaseTypeEnum.GeneralLedgerAccount Then
                 If gBranchCode(objDaily.AcNo) <> objDaily.BranchCode Then
-                    ' On failure this helper appends its message to the class's ErrorStr, not
-                    ' to objDaily.ErrorStr. Callers must read both to see every reason.
+                    ' On failure this helper appends its message to the class's ErrorStr; the
+                    ' message is moved to objDaily.ErrorStr, where the other reasons go.
+                    Dim lErrLen As Integer = Len(ErrorStr)
                     If CheckInterBrAcExists(objDaily.CurrencyCode, objDaily.BranchCode, gBranchCode(objDaily.AcNo)) = False Then
+                        objDaily.ErrorStr = objDaily.ErrorStr & Mid(ErrorStr, lErrLen + 1)
+                        ErrorStr = Left(ErrorStr, lErrLen)
                         IsValidForChargesNew = False
                         Exit Function
                     End If
