@@ -16,23 +16,25 @@ Partial Public Class bChargeCalcARS
             Dim rsSlabRow As DataRow
             Dim i As Short, lNoOfUnits As Long
             i = fFindSlabOnAmt(pAmount, pEndDate, rsSlab, True)
+            If i = -1 Then Return 0
             ' The slab index from fFindSlabOnAmt is one-based, hence the minus one.
             rsSlabRow = rsSlab.Rows(i - 1)
             ' A positive flat charge is returned as it stands, with no Fixed, Minimum or Maximum
             ' applied.
-            If Not IsDBNull(rsSlabRow.Item("Flat")) And rsSlabRow.Item("Flat") > 0 Then
+            If Not IsDBNull(rsSlabRow.Item("Flat")) AndAlso rsSlabRow.Item("Flat") > 0 Then
                 GetPortfolioChg = rsSlabRow.Item("Flat")
             Else
-                ' Assigning to a Long rounds the block count to a whole number. Example: amount
-                ' 10000, BlockNo 1000 and Free 2 give 10 - 2 = 8 units.
-                lNoOfUnits = pAmount / rsSlabRow.Item("BlockNo")
+                ' The block count is rounded up before it is assigned to the Long, so a part block
+                ' counts as a whole one. Example: amount 10000, BlockNo 1000 and Free 2 give 10 - 2
+                ' = 8 units.
+                lNoOfUnits = Ceil(pAmount / rsSlabRow.Item("BlockNo"), 1)
                 If lNoOfUnits > 0 Then
                     lNoOfUnits = lNoOfUnits - IIf(IsDBNull(rsSlabRow.Item("Free")), 0, rsSlabRow.Item("Free"))
                 End If
                 ' When free units exceed the count, no rate charge is taken, but Fixed is still
                 ' added below.
                 If lNoOfUnits >= 0 Then
-                    If IsDBNull(rsSlabRow.Item("Percentage")) Or rsSlabRow.Item("Percentage") <= 0 Then
+                    If IsDBNull(rsSlabRow.Item("Percentage")) OrElse rsSlabRow.Item("Percentage") <= 0 Then
                         If rsSlabRow.Item("BlockNo") > 0 Then
                             lNoOfUnits = Ceil(lNoOfUnits, 1)
                             GetPortfolioChg = lNoOfUnits * IIf(IsDBNull(rsSlabRow.Item("BlockCharge")), 0, rsSlabRow.Item("BlockCharge"))
@@ -87,7 +89,7 @@ Partial Public Class bChargeCalcARS
             If i = -1 Then
             Else
                 rsSlabRow = pRsSlab.Rows(i - 1)
-                If Not IsDBNull(rsSlabRow.Item("Flat")) And rsSlabRow.Item("Flat") > 0 Then
+                If Not IsDBNull(rsSlabRow.Item("Flat")) AndAlso rsSlabRow.Item("Flat") > 0 Then
                     lChargeAmt = rsSlabRow.Item("Flat")
                 Else
                     If rsSlabRow.Item("BlockNo") > 0 Then
@@ -108,7 +110,7 @@ Partial Public Class bChargeCalcARS
                         lChargeAmt = lNoOfUnits * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
                     End If
                     If lNoOfUnits > 0 Then
-                        If IsDBNull(rsSlabRow.Item("Percentage")) Or rsSlabRow.Item("Percentage") <= 0 Then
+                        If IsDBNull(rsSlabRow.Item("Percentage")) OrElse rsSlabRow.Item("Percentage") <= 0 Then
                             If rsSlabRow.Item("BlockNo") > 0 Then
                                 lChargeAmt = lNoOfUnits * IIf(IsDBNull(rsSlabRow.Item("BlockCharge")), 0, rsSlabRow.Item("BlockCharge"))
                             End If
@@ -124,7 +126,7 @@ Partial Public Class bChargeCalcARS
                     End If
                 End If
             End If
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso rsSlabRow IsNot Nothing Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, lOperationsInYear, 0,
                      rsSlabRow.Item("Fixed"),
                         rsSlabRow.Item("Flat"),
