@@ -346,7 +346,7 @@ Partial Public Class bDailyTransactions
                     ' The login user must hold inter-branch rights before any inter-branch
                     ' warning is raised.
                     If Not IBEntryAllowedForUser() Then
-                        ErrorStr = ErrorStr & "Inter Branch Transactions Not Allowed For Login User"
+                        ErrorStr = ErrorStr & "Inter Branch Transactions Not Allowed For Login User" & "|"
                         blnValidAc = False
                         GoTo TrnInvalid
                     End If
