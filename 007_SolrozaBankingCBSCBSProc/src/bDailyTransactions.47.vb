@@ -501,7 +501,7 @@ Partial Public Class bDailyTransactions
                 If myAccount.BaseType <> 1 Then
                     If gBranchCode(mvarAcNo) <> mvarBranchCode Then
                         If IBEntryAllowedForUser() = False Then
-                            ErrorStr = ErrorStr & "Inter Branch Transactions Not Allowed For Login User"
+                            ErrorStr = ErrorStr & "Inter Branch Transactions Not Allowed For Login User" & "|"
                             isValidAccount = False
                             Exit Function
                         End If
