@@ -764,7 +764,7 @@ Public Class bStaffSalary
                         ' this point and is released only in Finally. BranchGrade is that of the
                         ' posting branch.
                         If IBEntryAllowedForUser(objDaily.CurrencyCode, objDaily.BranchCode, objDaily.OperatorID, pPasingLevel, CInt(bBranch.BranchGrade), objDaily.AcNo) = False Then
-                            ErrorStr = ErrorStr + "Inter Branch Transactions Not Allowed For Login User"
+                            ErrorStr = ErrorStr + "Inter Branch Transactions Not Allowed For Login User|"
                             Return False
                         End If
                     End If
