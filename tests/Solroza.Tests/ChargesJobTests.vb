@@ -129,6 +129,74 @@ Public Class ChargesJobTests
         Assert.Equal(0D, tax)
     End Sub
 
+    ' A block charge of 10 a started 1000 up to 100000 and 8 a started 1000 above, no flat amount.
+    ' A portfolio of 2500 takes three blocks, 150500 takes 151 and an amount above the slabs nothing.
+    <Fact>
+    Public Sub APortfolioChargeCountsEveryStartedBlock()
+        Client.Run(AddressOf PortfolioScenario)
+    End Sub
+
+    Private Shared Sub PortfolioScenario()
+        BlockSlabs()
+        Dim calc As New bChargeCalc
+        Assert.Equal(30D, calc.GetPortfolioChg(BlockPattern, SubPattern, WorkingDate, WorkingDate, 2500D))
+        Assert.Equal(1208D, calc.GetPortfolioChg(BlockPattern, SubPattern, WorkingDate, WorkingDate, 150500D))
+        Assert.Equal(0D, calc.GetPortfolioChg(BlockPattern, SubPattern, WorkingDate, WorkingDate, 250000D))
+    End Sub
+
+    ' The same slabs priced on a value of 2500: with no flat amount the blocks are charged, 2.5 at 10.
+    <Fact>
+    Public Sub ASlabWithoutAFlatChargeIsPricedByItsBlocks()
+        Client.Run(AddressOf ValueScenario)
+    End Sub
+
+    Private Shared Sub ValueScenario()
+        BlockSlabs()
+        Dim pl As Double
+        Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
+    End Sub
+
+    ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5.
+    <Fact>
+    Public Sub AFlatServiceTaxWithAnAddOnItemIsWorkedOut()
+        Client.Run(AddressOf FlatTaxScenario)
+    End Sub
+
+    Private Shared Sub FlatTaxScenario()
+        Dim taxHd As New bsTaxMaster With {.Descr = "J23 FLAT TAX", .GlAcNo = TaxHead}
+        Assert.True(taxHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim addOnHd As New bsTaxMaster With {.Descr = "J23 ADD-ON", .GlAcNo = TaxHead}
+        Assert.True(addOnHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim tp As New STaxPatterns With {.TaxCode = taxHd.Code, .PatternName = "J23 FLAT FIVE", .ValidFrom = WorkingDate,
+            .ValidTo = #12/31/2099#, .FromRS = 0, .ToRS = 1000000D, .Flat = 5D}
+        Assert.True(tp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim addOn As New TaxAddOns With {.TaxCode = taxHd.Code, .PatternCode = tp.PatternCode, .TaxAddONItemCode = addOnHd.Code, .Rate_Renamed = 2D}
+        Assert.True(addOn.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim info As String = ""
+        Assert.Equal(5D, New bChargeCalc().GetServicetax(taxHd.Code, tp.PatternCode, IncomeHead, WorkingDate, 100D, info))
+    End Sub
+
+    Friend Const BlockPattern As String = "27"
+
+    ' Sub-pattern 27/1 charged on a value, its two block slabs left without a flat amount. Once.
+    Private Shared Sub BlockSlabs()
+        Dim sp As New bChargesSubPattern
+        If sp.GetRecord(BlockPattern, SubPattern) Then Return
+        sp = New bChargesSubPattern With {.PatternNo = BlockPattern, .SubPatternNo = SubPattern, .Description = "J23 BLOCKS",
+            .ApplyAmtType = 6, .Operator1 = 1}
+        Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+        Dim slab As New bChargesSubPatternSlab
+        Dim slabs As DataTable = slab.GetEmptySlab()
+        For Each band As Decimal() In {New Decimal() {0D, 100000D, 10D}, New Decimal() {100001D, 200000D, 8D}}
+            Dim row As DataRow = slabs.NewRow()
+            row("PatternNo") = BlockPattern : row("SubPatternNo") = SubPattern : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = band(0) : row("SlabTo") = band(1) : row("Fixed") = 0 : row("Free") = 0
+            row("PerUnitCharge") = 0 : row("BlockNo") = 1000 : row("BlockCharge") = band(2) : row("Percentage") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            slabs.Rows.Add(row)
+        Next
+        Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+    End Sub
+
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
     ' the tax pattern above the charge; the charge set for SB accounts of the branch's grade. Once.
     Friend Shared Sub ChequeBookCharge()
