@@ -273,13 +273,12 @@ Exit_For:
             RaiseEvent PrintData(strLine)
             strLine = ""
             strSubGroupName = "Total Charges"
-            ' The label is right-aligned to end at column 79, and the amount is padded to 10
-            ' characters. For example, "Total Charges" (13 characters) gets 66 leading spaces, and
-            ' 1234.5 prints as "1234.50" after 3 spaces. Amounts longer than 10 characters are cut
-            ' by Left.
+            ' The label is right-aligned to end at column 79, and the amount is padded to at least
+            ' 10 characters. For example, "Total Charges" (13 characters) gets 66 leading spaces,
+            ' and 1234.5 prints as "1234.50" after 3 spaces. Longer amounts print in full.
             strLine = Space(79 - Len(strSubGroupName)) & Left(strSubGroupName, 25) & " "
-            strSubGroupName = Left(Format(mvarAcCloseTotalChg, "#####0.00"), 10)
-            strLine = strLine & Space(10 - Len(strSubGroupName)) & Left(strSubGroupName, 10) & " "
+            strSubGroupName = Format(mvarAcCloseTotalChg, "#####0.00")
+            strLine = strLine & Space(Math.Max(0, 10 - Len(strSubGroupName))) & strSubGroupName & " "
             RaiseEvent PrintData(strLine)
             strLine = StrDup(100, "-")
             RaiseEvent PrintData(strLine)
