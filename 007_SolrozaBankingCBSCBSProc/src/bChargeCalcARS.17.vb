@@ -113,11 +113,11 @@ Partial Public Class bChargeCalcARS
                                                             Or HttpContext.Current.Request("IsDel") > 0)) Then
                                                                 ' For authorise, view, print or delete requests
                                                                 ' given a default amount, the tax is taken on the
-                                                                ' charge less rate% of it. For example 118 at 18%
-                                                                ' gives 21.24, then (118 - 21.24) * 18 / 100 =
-                                                                ' 17.4168, which is floored to 17.41.
-                                                                mTaxableAmt = pInOutComm_Chg * mSTaxRate / 100
-                                                                mTaxableAmt = (pInOutComm_Chg - mTaxableAmt) * mSTaxRate / 100
+                                                                ' charge without its tax. For example 118 at 18%
+                                                                ' gives 118 * 100 / 118 = 100, then 100 * 18 / 100
+                                                                ' = 18.
+                                                                mTaxableAmt = pInOutComm_Chg * 100 / (100 + mSTaxRate)
+                                                                mTaxableAmt = mTaxableAmt * mSTaxRate / 100
                                                             Else
                                                                 mTaxableAmt = pInOutComm_Chg * mSTaxRate / 100
                                                             End If
