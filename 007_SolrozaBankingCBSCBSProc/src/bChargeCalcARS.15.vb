@@ -352,6 +352,9 @@ Partial Public Class bChargeCalcARS
                         Else
                             mCommSlab = (mSlabValue - mRowSlab("SlabFrom")) + 1
                         End If
+                        If mCommSlab < 0 Then
+                            mCommSlab = 0
+                        End If
 
                         '****** SLAB BASED COMM ******
                         'SLAB WISE COMM IS NOT CALC HERE
