@@ -75,6 +75,7 @@ Partial Public Class bChargeCalcARS
                 brgrade = rsBrLedger.Rows(0).Item("PatternNo")
                 pPLAcno = CDbl(rsBrLedger.Rows(0).Item("PLAcNo"))
                 rsPatSubPatSlabs = vCalData.GetPatSubPatSlabs(brgrade, CStr(pSubPatNo))
+                vStr = pSubPatNo & ""
                 rsPatSubTypeRule = vCalData.GetPatSubPatTypeRule(brgrade, vStr, vChgCalBasis, vFixedChgRate, vApplyAmtType, vFreq)
 
                 ' These values are read from row 0 of the rule table, so at least one rule row
