@@ -72,7 +72,7 @@ Partial Public Class bChargeCalcARS
                             ' Only the first detail row is used. Its PLAcNo is also handed back to
                             ' the caller through pPLAcno.
                             pPatternNo = rsPLAcDetail.Rows(0).Item("PatternNo")
-                            pPLAcno = rsPLAcDetail.Rows(0).Item("PLAcNo")
+                            pPLAcno = IIf(IsDBNull(rsPLAcDetail.Rows(0).Item("PLAcNo")), 0, rsPLAcDetail.Rows(0).Item("PLAcNo"))
 
                             rsChgSlab = dDBChargeCalc.GetPatSubPatSlabs(pPatternNo, CStr(pSubPatNo))
 
