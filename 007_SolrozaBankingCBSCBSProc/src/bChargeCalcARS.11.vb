@@ -334,14 +334,13 @@ Partial Public Class bChargeCalcARS
 
 
                         If lSlabRow.Item("PerUnitCharge") > 0 Then
-                            ' When PerUnitCharge is positive, the count is reset to the raw slab
-                            ' value, so Free is not deducted from the per-unit amount or from
-                            ' anything computed after this.
-                            lBlkNo = lSlab
+                            ' When PerUnitCharge is positive, the per-unit amount is taken on the
+                            ' raw slab value, so Free is not deducted from it. The block count
+                            ' above is kept for the steps after this.
                             If pNoofBook <> 0 Then
-                                lChgAmount = pNoofBook * lBlkNo * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
+                                lChgAmount = pNoofBook * lSlab * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
                             Else
-                                lChgAmount = lBlkNo * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
+                                lChgAmount = lSlab * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
                             End If
 
                         End If
