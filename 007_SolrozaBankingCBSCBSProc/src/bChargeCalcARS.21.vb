@@ -128,7 +128,7 @@ Partial Public Class bChargeCalcARS
                                         mTaxPercent = IIf(IsDBNull(DR1("Rate")), 0, DR1("Rate"))
                                         mTaxExemPer = IIf(IsDBNull(DR1("Exemption")), 0, DR1("Exemption"))
 
-                                        If mTaxPercent > 0 Then
+                                        If mTaxPercent > 0 And mPercentage > 0 Then
 
                                             'Service Tax Calculation And Deduct Data
 
@@ -148,7 +148,7 @@ Partial Public Class bChargeCalcARS
 
                                         End If
                                         'Service Tax Calculation with Exemption %
-                                        If mTaxExemPer > 0 And mTaxPercent > 0 Then
+                                        If mTaxExemPer > 0 And mTaxPercent > 0 And mPercentage > 0 Then
                                             ' The exempt part comes off both the add-on line and
                                             ' the running total. For example, a 50% exemption on
                                             ' an add-on of 20 leaves 10.
@@ -269,8 +269,7 @@ Partial Public Class bChargeCalcARS
                     If dr("PerUnitCharge") > 0 Then
                         ' The per-unit charge uses the full amount and ignores Free. A percentage,
                         ' or a block size with no percentage, replaces it below.
-                        mTAmt = pAmt
-                        FChGForCashDepositForAmount = (mTAmt * IIf(IsDBNull(dr("PerUnitCharge")), 0, dr("PerUnitCharge")))
+                        FChGForCashDepositForAmount = (pAmt * IIf(IsDBNull(dr("PerUnitCharge")), 0, dr("PerUnitCharge")))
 
                     End If
 
