@@ -378,7 +378,7 @@ Partial Public Class bChargeCalcARS
 
             If Len(Trim(mActype)) = 1 Then
                 mTempActype = "00" & Trim(mActype)
-            ElseIf Len(mActype) = 2 Then
+            ElseIf Len(Trim(mActype)) = 2 Then
                 mTempActype = "0" & Trim(mActype)
             Else
                 mTempActype = Trim(mActype)
