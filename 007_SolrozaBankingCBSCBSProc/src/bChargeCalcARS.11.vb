@@ -311,7 +311,7 @@ Partial Public Class bChargeCalcARS
                     lSlabRow = lNewRS.Rows(lSlabNo - 1)
                     ' The Flat rate, times pNoofBook when that is nonzero, skips Fixed, the
                     ' percentage and the Minimum/Maximum limits.
-                    If Not (IsDBNull(lSlabRow.Item("Flat")) = True) And _
+                    If Not (IsDBNull(lSlabRow.Item("Flat")) = True) AndAlso _
                         lSlabRow.Item("Flat") > 0 Then
 
                         ' A zero pNoofBook means a single charge, not a zero charge.
@@ -350,7 +350,7 @@ Partial Public Class bChargeCalcARS
                         ' Otherwise the per-unit amount, or zero, is kept.
                         If lBlkNo > 0 Or pGetFixednFlatOnly = True Then
                             If IsDBNull(lSlabRow.Item("Percentage")) = True _
-                            Or lSlabRow.Item("Percentage") <= 0 Then
+                            OrElse lSlabRow.Item("Percentage") <= 0 Then
                                 If lSlabRow.Item("BlockNo") > 0 Then
                                     lBlkNo = Ceil(lBlkNo, 1)
                                     lChgAmount = lBlkNo * IIf(IsDBNull(lSlabRow.Item("BlockCharge")) = True, 0, lSlabRow.Item("BlockCharge"))
