@@ -95,6 +95,45 @@ Public Class ChargesJobTests
         Assert.Equal(50D, waived.Percentage)
     End Sub
 
+    ' The ARS copy of the charges engine, run as a client runs it on the same charge: the cheque book
+    ' sub-pattern's flat 50 slab gives a commission of 50 to the charge's income head; a second
+    ' sub-pattern with the same slab but marked exempted charges nothing.
+    <Fact>
+    Public Sub TheArsEngineTakesTheFlatSlabAndSparesAnExemptedSubPattern()
+        Client.Run(AddressOf ArsScenario)
+    End Sub
+
+    Private Shared Sub ArsScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
+        ChequeBookCharge()
+        Const Exempt As String = "3"
+        Dim sp As New bChargesSubPattern
+        If Not sp.GetRecord(Pattern, Exempt) Then
+            sp = New bChargesSubPattern With {.PatternNo = Pattern, .SubPatternNo = Exempt, .Description = "J23 EXEMPTED",
+                .ApplyAmtType = 6, .Exempted = 1, .Operator1 = 1}
+            Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+            Dim slab As New bChargesSubPatternSlab
+            Dim slabs As DataTable = slab.GetEmptySlab()
+            Dim row As DataRow = slabs.NewRow()
+            row("PatternNo") = Pattern : row("SubPatternNo") = Exempt : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = 0 : row("SlabTo") = 1000000D : row("Fixed") = 0 : row("Flat") = 50D : row("Free") = 0
+            row("PerUnitCharge") = 0 : row("BlockNo") = 0 : row("BlockCharge") = 0 : row("Percentage") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            slabs.Rows.Add(row)
+            Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+        End If
+
+        Dim sb As Double = OpenAccountAt(Br, "J23 ARS CUSTOMER")
+        Dim ars As New bChargeCalcARS
+        Dim plAcNo As Double
+        Dim chg As Integer = EnumCharges.ChargesEnum.chgChequebookIssueCharges
+        Assert.Equal(50D, ars.GetRunTimeCommForDailyDep(sb, chg, Pattern, SubPattern, plAcNo, 25, 1, Br))
+        Assert.Equal(IncomeHead, plAcNo)
+        Assert.Equal(0D, ars.GetRunTimeChgForPatternSubPattern(sb, chg, Pattern, Exempt, plAcNo, 25, 1, Br))
+    End Sub
+
     ' A slab that charges per unit and by block alike (1 a leaf; 5 a block of 10 leaves, none free): a
     ' book of 25 leaves takes the block charge on its 3 blocks, 15, not on the 25 leaves themselves.
     <Fact>
