@@ -61,11 +61,10 @@ Partial Public Class bChargeCalc
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
                         ' A per-unit rate charges every deposit, because Free is not deducted on
                         ' this path.
-                        lBlockNo = NoOfCashDeposit
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = NoOfCashDeposit * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
-                    ' When free units cover the whole count, no charge is made at all, not even
-                    ' Fixed or Minimum.
+                    ' When free units cover the whole count, no charge beyond a per-unit amount is
+                    ' made, not even Fixed or Minimum.
                     If lBlockNo > 0 Then
                         If IsDBNull(rsTempSlab.Item("Percentage")) OrElse rsTempSlab.Item("Percentage") <= 0 Then
                             If rsTempSlab.Item("BlockNo") > 0 Then
@@ -167,8 +166,7 @@ Partial Public Class bChargeCalc
                     ' Percentage apply to the withdrawn total. Free is not deducted on the
                     ' per-unit path.
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
-                        lBlockNo = lNoOfCashWithdrawal
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = lNoOfCashWithdrawal * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
                     If lBlockNo > 0 Then
                         If IsDBNull(rsTempSlab.Item("Percentage")) OrElse rsTempSlab.Item("Percentage") <= 0 Then
@@ -244,8 +242,7 @@ Partial Public Class bChargeCalc
                         lBlockNo -= IIf(IsDBNull(rsTempSlab.Item("Free")), 0, rsTempSlab.Item("Free"))
                     End If
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
-                        lBlockNo = lNoOfCashWithdrawal
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = lNoOfCashWithdrawal * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
                     If lBlockNo > 0 Then
                         ' With BlockNo 0 and Free 0, a total of 50000 at Percentage 0.5 gives 250.
