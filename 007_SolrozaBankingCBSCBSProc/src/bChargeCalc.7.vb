@@ -82,11 +82,10 @@ CheckTrnChargeExists:
                         mChargeBase = mChargeBase - IIf(IsDBNull(rsSlab.Item("Free")), 0, rsSlab.Item("Free"))
                     End If
 
-                    ' A positive PerUnitCharge resets the base to the raw count, so the block
-                    ' and free adjustment no longer applies.
+                    ' A positive PerUnitCharge is taken on the raw count, without the block and
+                    ' free adjustment; a block or percentage charge below still uses the base.
                     If rsSlab.Item("PerUnitCharge") > 0 Then
-                        mChargeBase = mTempChargeBase
-                        mCalculatedChg = (mChargeBase * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge")))
+                        mCalculatedChg = (mTempChargeBase * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge")))
                     End If
 
                     ' When free units use up the whole base, Fixed, Minimum and Maximum are
@@ -245,8 +244,7 @@ CheckTrnChargeExists:
                         End If
 
                         If rsSlab.Item("PerUnitCharge") > 0 Then
-                            mChargeBase = mTempChargeBase
-                            mCalculatedChg = (mChargeBase * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge")))
+                            mCalculatedChg = (mTempChargeBase * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge")))
                         End If
 
                         If mChargeBase > 0 Then
