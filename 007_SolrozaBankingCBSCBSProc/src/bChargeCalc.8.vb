@@ -64,13 +64,12 @@ Partial Public Class bChargeCalc
                         ' Without blocks, Free is taken off in base units.
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Free")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("Free"))
                     End If
-                    ' A positive per-unit rate resets the quantity to the whole base, dropping
-                    ' both Free and BlockNo. Its amount survives only when Percentage is null or
-                    ' not positive and BlockNo is not positive; otherwise the next step overwrites
+                    ' A positive per-unit rate is taken on the whole base, dropping both Free
+                    ' and BlockNo. Its amount survives only when Percentage is null or not
+                    ' positive and BlockNo is not positive; otherwise the next step overwrites
                     ' it.
                     If pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge"))
                     End If
 
                     ' Fixed, Minimum and Maximum apply only inside this branch. A quantity of zero
@@ -166,8 +165,7 @@ Partial Public Class bChargeCalc
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(lRowCol("Free")), 0, lRowCol("Free"))
                     End If
                     If lRowCol("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(lRowCol("PerUnitCharge")), 0, lRowCol("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(lRowCol("PerUnitCharge")), 0, lRowCol("PerUnitCharge"))
                     End If
 
                     If lQtyAmt > 0 Then
@@ -253,8 +251,7 @@ Partial Public Class bChargeCalc
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(lcolRow("Free")), 0, lcolRow("Free"))
                     End If
                     If lcolRow("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(lcolRow("PerUnitCharge")), 0, lcolRow("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(lcolRow("PerUnitCharge")), 0, lcolRow("PerUnitCharge"))
                     End If
                     If lQtyAmt > 0 Then
                         If IsDBNull(lcolRow("Percentage")) OrElse lcolRow("Percentage") <= 0 Then
