@@ -112,11 +112,10 @@ Partial Public Class bChargeCalc
                         ' Per-unit charging uses the full count with no free units deducted. The
                         ' result survives only when the slab has neither a percentage nor blocks,
                         ' because the next step otherwise replaces it.
-                        mCalcAmt = mRSCount
                         If pNoofBook <> Nothing Then
-                            mChgAmt = pNoofBook * mCalcAmt * IIf(IsDBNull(rSlab.Item("PerUnitCharge")), 0, rSlab.Item("PerUnitCharge"))
+                            mChgAmt = pNoofBook * mRSCount * IIf(IsDBNull(rSlab.Item("PerUnitCharge")), 0, rSlab.Item("PerUnitCharge"))
                         Else
-                            mChgAmt = mCalcAmt * IIf(IsDBNull(rSlab.Item("PerUnitCharge")), 0, rSlab.Item("PerUnitCharge"))
+                            mChgAmt = mRSCount * IIf(IsDBNull(rSlab.Item("PerUnitCharge")), 0, rSlab.Item("PerUnitCharge"))
                         End If
 
                     End If
