@@ -67,11 +67,10 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
                     'per unit calculation
                     If pRsSlab.Rows(0).Item("PerUnitCharge") > 0 Then
-                        ' This resets the base to the full unit count, so Free is not deducted
-                        ' for per-unit charging. If BlockNo or Percentage is set, the per-unit
-                        ' amount is overwritten below.
-                        mBlockNo = mTotalUnit
-                        mCalcGName = (mBlockNo * (IIf(IsDBNull(pRsSlab.Rows(0).Item("PerUnitCharge")), 0, pRsSlab.Rows(0).Item("PerUnitCharge"))))
+                        ' The per-unit amount is taken on the full unit count, so Free is not
+                        ' deducted for per-unit charging. If BlockNo or Percentage is set, the
+                        ' per-unit amount is overwritten below.
+                        mCalcGName = (mTotalUnit * (IIf(IsDBNull(pRsSlab.Rows(0).Item("PerUnitCharge")), 0, pRsSlab.Rows(0).Item("PerUnitCharge"))))
                     End If
 
                     ' When free units use up the whole base, no charge is computed and neither
