@@ -169,8 +169,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         ' A per-unit charge uses the full month count with no Free deduction. The
                         ' percentage or block charge below replaces this value when it applies.
                         If Not IsDBNull(lSlabRow.Item("PerUnitCharge")) AndAlso lSlabRow.Item("PerUnitCharge") > 0 Then
-                            mBaseAmt = lBaseType
-                            mTmpChg = mBaseAmt * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")), 0, lSlabRow.Item("PerUnitCharge")) 'ADDED FOR EQT_NEW
+                            mTmpChg = lBaseType * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")), 0, lSlabRow.Item("PerUnitCharge")) 'ADDED FOR EQT_NEW
                         End If
                         If mBaseAmt > 0 Then
                             If IsDBNull(lSlabRow.Item("Percentage")) OrElse lSlabRow.Item("Percentage") <= 0 Then
