@@ -54,7 +54,7 @@ Partial Public Class bChargeCalc
                         If pRsSlab.Rows(0).Item("PerUnitCharge") > 0 Then
                             ' The per-unit charge uses the full amount, without the Free
                             ' deduction. A percentage or block charge below replaces it.
-                            ChargeableAmt = loanBalAmt : ChargeAmt = ChargeableAmt * IIf(IsDBNull(pRsSlab.Rows(0).Item("PerUnitCharge")), 0, pRsSlab.Rows(0).Item("PerUnitCharge"))
+                            ChargeAmt = loanBalAmt * IIf(IsDBNull(pRsSlab.Rows(0).Item("PerUnitCharge")), 0, pRsSlab.Rows(0).Item("PerUnitCharge"))
                         End If
 
                         ' When nothing is left after Free, Fixed and the Minimum and Maximum
