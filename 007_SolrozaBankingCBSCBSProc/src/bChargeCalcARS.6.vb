@@ -85,8 +85,7 @@ Partial Public Class bChargeCalcARS
                     End If
 
                     If rsSlb("PerUnitCharge") > 0 Then
-                        temp = pNoCashDep
-                        pChg = temp * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
+                        pChg = pNoCashDep * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
 
                     End If
 
@@ -219,8 +218,7 @@ Partial Public Class bChargeCalcARS
                     End If
 
                     If rsSlb("PerUnitCharge") > 0 Then
-                        temp = pNoCashDep
-                        pChg = temp * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
+                        pChg = pNoCashDep * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
 
                     End If
 
@@ -322,8 +320,7 @@ Partial Public Class bChargeCalcARS
                     End If
 
                     If rsSlb("PerUnitCharge") > 0 Then
-                        temp = pNoCashDep
-                        pChg = temp * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
+                        pChg = pNoCashDep * IIf(IsDBNull(rsSlb("PerUnitCharge")), 0, rsSlb("PerUnitCharge"))
 
                     End If
 
