@@ -73,11 +73,10 @@ Partial Public Class bChargeCalcARS
                         lvngvnNoOfMthBelowBal1 = lvngvnNoOfMthBelowBal1 - IIf(IsDBNull(lrsTemp("Free")), 0, lrsTemp("Free"))
                     End If
 
-                    ' Per-unit charging resets the unit count to the full count, so Free is
-                    ' ignored. A block or percentage charge below still replaces this value.
+                    ' Per-unit charging uses the full count, so Free is ignored. A block or
+                    ' percentage charge below still replaces this value.
                     If lrsTemp("PerUnitCharge") > 0 Then
-                        lvngvnNoOfMthBelowBal1 = lvnNoOfDaysBelowBal
-                        lvnChargeCalc = lvngvnNoOfMthBelowBal1 * IIf(IsDBNull(lrsTemp("PerUnitCharge")), 0, lrsTemp("PerUnitCharge"))
+                        lvnChargeCalc = lvnNoOfDaysBelowBal * IIf(IsDBNull(lrsTemp("PerUnitCharge")), 0, lrsTemp("PerUnitCharge"))
                     End If
 
                     ' When Free covers the whole count, nothing is charged here and Fixed and
@@ -213,8 +212,7 @@ Partial Public Class bChargeCalcARS
                     End If
 
                     If lrsTemp("PerUnitCharge") > 0 Then
-                        lvngvnNoOfMthBelowBal1 = lvngvnNoOfMthBelowBal
-                        FChGForMthsBelowMinBal = lvngvnNoOfMthBelowBal1 * IIf(IsDBNull(lrsTemp("PerUnitCharge")), 0, lrsTemp("PerUnitCharge"))
+                        FChGForMthsBelowMinBal = lvngvnNoOfMthBelowBal * IIf(IsDBNull(lrsTemp("PerUnitCharge")), 0, lrsTemp("PerUnitCharge"))
                     End If
 
 
