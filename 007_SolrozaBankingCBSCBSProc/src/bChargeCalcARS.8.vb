@@ -110,12 +110,11 @@ Partial Public Class bChargeCalcARS
 
                     ''If PerUnt value has given'''
                     If pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge") > 0 Then
-                        ' A per-unit rate resets the base to the full unreduced value, so blocks
-                        ' and Free are ignored. For example, 5 units at a PerUnitCharge of 20 give
+                        ' A per-unit rate is taken on the full unreduced value, so blocks and
+                        ' Free are ignored. For example, 5 units at a PerUnitCharge of 20 give
                         ' 100. This result stands only when the slab has no Percentage and no
                         ' BlockNo; otherwise the branch below replaces it.
-                        lvarChgBase = lvarChgBaseType
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarChgBaseType) * IIf(IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge"))
                     End If
 
 
@@ -267,8 +266,7 @@ Partial Public Class bChargeCalcARS
 
                     If lvarRsSlab("PerUnitCharge") > 0 Then
                         'If PerUnt value has given
-                        lvarChgBase = lvarChgBaseType
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarChgBaseType) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
                     End If
 
 
@@ -415,10 +413,9 @@ Partial Public Class bChargeCalcARS
                     If lvarRsSlab("PerUnitCharge") > 0 Then
 
                         ' The per-unit charge uses all withdrawals, free ones included.
-                        lvarChgBase = lvarNoOfCashWthDrl
 
                         'If PerUnt value has given
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarNoOfCashWthDrl) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
                     End If
 
 
