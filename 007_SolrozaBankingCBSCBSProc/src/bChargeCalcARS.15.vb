@@ -125,11 +125,10 @@ Partial Public Class bChargeCalcARS
 
             '****** SLAB DEPENDENT COMMISSION ******
             If mDBData.Rows(0).Item("PerUnitCharge") > 0 Then
-                ' Per-unit charging resets the units to the whole amount, so blocks and free
-                ' units are ignored: 1000 at 0.01 per unit gives 10. A percentage or block
+                ' Per-unit charging is taken on the whole amount, so blocks and free units
+                ' are ignored: 1000 at 0.01 per unit gives 10. A percentage or block
                 ' charge below still replaces this when units are positive.
-                mSearchDate = mCommSlab
-                mCommToPayFix = mSearchDate * IIf(IsDBNull(mDBData.Rows(0).Item("PerUnitCharge")), 0, mDBData.Rows(0).Item("PerUnitCharge"))
+                mCommToPayFix = mCommSlab * IIf(IsDBNull(mDBData.Rows(0).Item("PerUnitCharge")), 0, mDBData.Rows(0).Item("PerUnitCharge"))
             End If
 
             ' The rate, the fixed charge and the limits apply only while chargeable units
@@ -376,8 +375,7 @@ Partial Public Class bChargeCalcARS
                         If mRowSlab("PerUnitCharge") > 0 Then
                             ' Per-unit charging uses the slab's whole unit count, ignoring
                             ' blocks and free units.
-                            mFromAmount = mCommSlab
-                            mCommToPayFix = mFromAmount * IIf(IsDBNull(mRowSlab("PerUnitCharge")), 0, mRowSlab("PerUnitCharge"))
+                            mCommToPayFix = mCommSlab * IIf(IsDBNull(mRowSlab("PerUnitCharge")), 0, mRowSlab("PerUnitCharge"))
                         End If
 
                         ' For a slab that starts above the value, the count is zero or less,
