@@ -131,15 +131,14 @@ Partial Public Class bChargeCalcARS
                         lvarNoOfBooks = lvarNoOfBooks - IIf(IsDBNull(DrSlab("Free")), 0, DrSlab("Free"))
                     End If
 
-                    ' A per-unit charge resets the units to the full block value, so free units
-                    ' are not deducted here. Example: value 10 at 5 per unit gives 50, times
+                    ' A per-unit charge is taken on the full block value, so free units are not
+                    ' deducted from it. Example: value 10 at 5 per unit gives 50, times
                     ' pNoofBook when that is non-zero.
                     If DrSlab("PerUnitCharge") > 0 Then
-                        lvarNoOfBooks = lvarBlockValue
                         If pNoofBook Then
-                            GetChgForPatSubPat_ValueFinder = pNoofBook * lvarNoOfBooks * IIf(IsDBNull(DrSlab("PerUnitCharge")), 0, DrSlab("PerUnitCharge"))
+                            GetChgForPatSubPat_ValueFinder = pNoofBook * lvarBlockValue * IIf(IsDBNull(DrSlab("PerUnitCharge")), 0, DrSlab("PerUnitCharge"))
                         Else
-                            GetChgForPatSubPat_ValueFinder = lvarNoOfBooks * IIf(IsDBNull(DrSlab("PerUnitCharge")), 0, DrSlab("PerUnitCharge"))
+                            GetChgForPatSubPat_ValueFinder = lvarBlockValue * IIf(IsDBNull(DrSlab("PerUnitCharge")), 0, DrSlab("PerUnitCharge"))
                         End If
                     End If
 
