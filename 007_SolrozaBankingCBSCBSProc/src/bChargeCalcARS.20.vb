@@ -50,11 +50,9 @@ Partial Public Class bChargeCalcARS
                         mBaseAmt = mBaseAmt - IIf(IsDBNull(pRsSlab.Rows(0)("Free")), 0, pRsSlab.Rows(0)("Free"))
                     End If
                     If pRsSlab.Rows(0)("PerUnitCharge") > 0 Then
-                        ' Per-unit pricing resets the base to the full count, so Free is not
-                        ' deducted here. A later percentage or block charge overwrites this
-                        ' amount.
-                        mBaseAmt = ChgBaseAmt
-                        pCharge = mBaseAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
+                        ' Per-unit pricing uses the full count, so Free is not deducted from it.
+                        ' A later percentage or block charge overwrites this amount.
+                        pCharge = ChgBaseAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
                     End If
                     ' The percentage, block, Fixed and min/max steps run only on a positive base.
                     ' When Free uses up the whole base, the charge stays 0 or the per-unit amount,
