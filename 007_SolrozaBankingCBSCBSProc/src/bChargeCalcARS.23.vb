@@ -164,8 +164,7 @@ Partial Public Class bChargeCalcARS
                            ' A per-unit charge counts the whole base, ignoring BlockNo and Free.
                            ' The percentage or block rule below can still replace it.
                            If Not IsDBNull(lRs.Item("PerUnitCharge")) AndAlso lRs.Item("PerUnitCharge") > 0 Then
-                               lUnits = lBase
-                               lChg = lUnits * IIf(IsDBNull(lRs.Item("PerUnitCharge")), 0, lRs.Item("PerUnitCharge"))
+                               lChg = lBase * IIf(IsDBNull(lRs.Item("PerUnitCharge")), 0, lRs.Item("PerUnitCharge"))
                            End If
 
                            If lUnits > 0 Then
