@@ -69,8 +69,7 @@ Partial Public Class bChargeCalcARS
                     ' stands only if neither a percentage nor a block rule overwrites it
                     ' below.
                     If pRsSlab.Rows(0)("PerUnitCharge") > 0 Then
-                        mCalcAmt = mAmt
-                        FChGForAllWithdrawEntry = mCalcAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
+                        FChGForAllWithdrawEntry = mAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
                     End If
                     ' When nothing is chargeable, Fixed, Minimum and Maximum are all skipped.
                     If mCalcAmt > 0 Then
