@@ -106,8 +106,7 @@ Partial Public Class bChargeCalcARS
                     ' Example: 12 operations, no blocks, Free 2 and PerUnitCharge 15 give 10 * 15
                     ' = 150. A block or percentage charge computed below replaces this amount.
                     If rsSlabRow.Item("PerUnitCharge") > 0 Then
-                        lNoOfUnits = lOperationsInYear
-                        lChargeAmt = lNoOfUnits * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
+                        lChargeAmt = lOperationsInYear * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
                     End If
                     If lNoOfUnits > 0 Then
                         If IsDBNull(rsSlabRow.Item("Percentage")) OrElse rsSlabRow.Item("Percentage") <= 0 Then
