@@ -72,10 +72,9 @@ Partial Public Class bChargeCalc
                         End If
                         mMonth = mOpeningDate.Day
                         ' Seeds the loop test with the start date itself, so nothing is
-                        ' charged when the account opens on or after EndDate. The date is
-                        ' parsed from a day-month-year string, which depends on how CDate
-                        ' reads it under the current culture.
-                        mEndDate = CDate(mMonth & "-" & Month(mOpeningDate) & "-" & Year(mOpeningDate))
+                        ' charged when the account opens on or after EndDate. DateSerial
+                        ' builds the date from its parts, whatever the current culture.
+                        mEndDate = DateSerial(Year(mOpeningDate), Month(mOpeningDate), mMonth)
                         If objChargeCalc.DBType = DataBaseTypeEnum.SQLSERVER Then
                             ' On SQL Server the "##" prefix names a global temp table, and the
                             ' terminal id keeps each terminal's table separate.
@@ -99,7 +98,7 @@ Partial Public Class bChargeCalc
                             If ChgFreq = 0 Then
                                 ' Monthly windows end on the month's last day. February takes
                                 ' 29 days in any year divisible by 4.
-                                mEndDate = CDate(mMonth & "-" & Month(mOpeningDate) & "-" & Year(mOpeningDate))
+                                mEndDate = DateSerial(Year(mOpeningDate), Month(mOpeningDate), mMonth)
                             Else
                                 mEndDate = EndDate
                             End If
