@@ -78,9 +78,9 @@ Partial Public Class bChargeCalc
 								rsTable = AcObj.GetRangeOfRecordsForLockerCharges(rsAT.Item("Code"), rsB.Item("Code"), 0, Nothing, Nothing)
 							Else 
                                 If mIsYearlyFolioCheck Then
-                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate, "")
+                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate, "")
                                 Else
-                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, False, Nothing, "")
+                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, False, Nothing, "")
                                 End If
                             End If
 						Else
@@ -119,7 +119,7 @@ Partial Public Class bChargeCalc
 							' Folio charges, other than 153, 154 and 9033, need transaction data
 							' built before the per-account calculation. This is done only for a
 							' full run.
-							If rsCM.Item("GroupCode") = 10 And rsCM.Item("ChargesNo") <> "153" And rsCM.Item("ChargesNo") <> "154" And rsCM.Item("ChargesNo") <> "9033" Then
+							If Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 10 And rsCM.Item("ChargesNo") <> "153" And rsCM.Item("ChargesNo") <> "154" And rsCM.Item("ChargesNo") <> "9033" Then
 								If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
 									' SQL uses a "##" global temp table. The name includes branch
 									' and account type so each pair gets its own table, which is
