@@ -73,7 +73,7 @@ Partial Public Class bChargeCalcARS
 
                 ' Only the first matching row supplies the pattern and the PL account.
                 brgrade = rsBrLedger.Rows(0).Item("PatternNo")
-                pPLAcno = CDbl(rsBrLedger.Rows(0).Item("PLAcNo"))
+                pPLAcno = CDbl(IIf(IsDBNull(rsBrLedger.Rows(0).Item("PLAcNo")), 0, rsBrLedger.Rows(0).Item("PLAcNo")))
                 rsPatSubPatSlabs = vCalData.GetPatSubPatSlabs(brgrade, CStr(pSubPatNo))
                 vStr = pSubPatNo & ""
                 rsPatSubTypeRule = vCalData.GetPatSubPatTypeRule(brgrade, vStr, vChgCalBasis, vFixedChgRate, vApplyAmtType, vFreq)
