@@ -60,13 +60,9 @@ Partial Public Class bChargeCalcARS
                     End If
                 End If
 
-                mStartOfMonthDate = mvarLastDate
-                mvarFirstDate = mvarLastDate
-                mvarLastDate = DateAdd(DateInterval.Month, 1, mvarFirstDate)
-                ' The loop ends when the next window end still falls within pEndDate or the window
-                ' start has reached pEndDate. Otherwise the window end is clipped to pEndDate.
-                If mvarLastDate <= CDate(pEndDate) OrElse mvarFirstDate >= CDate(pEndDate) Then Exit Do
-                mvarLastDate = CDate(pEndDate)
+                ' Each count above already covers the whole period, pStartDate to pEndDate, so the
+                ' loop ends after this pass; another pass would count the same days again.
+                Exit Do
 
             Loop
 
