@@ -94,11 +94,10 @@ Partial Public Class bChargeCalc
 				lNoOfUnit = lNoOfUnit - IIf(IsDBNull(lDTSlab.Rows(0).Item("Free")) = True, 0, lDTSlab.Rows(0).Item("Free"))
 			End If
 
-			' A per-unit charge resets the units to the whole amount, ignoring blocks and free
-			' units. A percentage or block charge below then replaces this amount.
+			' A per-unit charge is taken on the whole amount, ignoring blocks and free units. A
+			' percentage or block charge below then replaces this amount.
 			If lDTSlab.Rows(0).Item("PerUnitCharge") > 0 Then
-				lNoOfUnit = lDepPreMatAmt
-				lTotCommAmt = lNoOfUnit * IIf(IsDBNull(lDTSlab.Rows(0).Item("PerUnitCharge")) = True, 0, lDTSlab.Rows(0).Item("PerUnitCharge"))
+				lTotCommAmt = lDepPreMatAmt * IIf(IsDBNull(lDTSlab.Rows(0).Item("PerUnitCharge")) = True, 0, lDTSlab.Rows(0).Item("PerUnitCharge"))
 			End If
 
 			' When the free units cover the amount, the fixed amount and the limits are not
@@ -175,6 +174,7 @@ Partial Public Class bChargeCalc
 			ElseIf PTDTable.Rows.Count = 0 Then
 			ElseIf IsDBNull(PTDTable.Rows(0).Item("Exempted")) = False AndAlso PTDTable.Rows(0).Item("Exempted") = 1 Then
 				GetRunTimeCommForDailyDep = 0
+				Exit Function
 			End If
 
 			PSDTable = objChg.GetPatSubPatSlabs(lPatternNo, pSubPatternNo)
@@ -249,6 +249,7 @@ Partial Public Class bChargeCalc
 					Dim lRowNo As Short
 					For Each Row_Renamed In PSDTable.Rows
 						lRowNo = lRowNo + 1
+						lTotCommAmt = 0
 
 						' Each slab is charged only on the part of the value that falls inside it.
 						' With slabs 1-100 and 101-500, a value of 250 gives blocks of 100 and
@@ -257,6 +258,9 @@ Partial Public Class bChargeCalc
 							lBlockValue = Row_Renamed.Item("SlabTo") - Row_Renamed.Item("SlabFrom") + 1
 						Else
 							lBlockValue = lSlabValue - Row_Renamed.Item("SlabFrom") + 1
+						End If
+						If lBlockValue < 0 Then
+							lBlockValue = 0
 						End If
 
 						If Row_Renamed.Item("BlockNo") > 0 Then
@@ -268,8 +272,7 @@ Partial Public Class bChargeCalc
 						End If
 
 						If Row_Renamed.Item("PerUnitCharge") > 0 Then
-							lNoOfUnit = lBlockValue
-							lTotCommAmt = lNoOfUnit * IIf(IsDBNull(Row_Renamed.Item("PerUnitCharge")) = True, 0, Row_Renamed.Item("PerUnitCharge"))
+							lTotCommAmt = lBlockValue * IIf(IsDBNull(Row_Renamed.Item("PerUnitCharge")) = True, 0, Row_Renamed.Item("PerUnitCharge"))
 						End If
 
 						If lNoOfUnit > 0 Then

@@ -35,6 +35,7 @@ Partial Public Class bChargeCalc
 		
 		Dim msg As String
 		Dim tmpStr As String
+		Dim intRowsBefore As Integer
 		
 		Try
 			ChargeMstObj = New dChargesMaster
@@ -77,9 +78,9 @@ Partial Public Class bChargeCalc
 								rsTable = AcObj.GetRangeOfRecordsForLockerCharges(rsAT.Item("Code"), rsB.Item("Code"), 0, Nothing, Nothing)
 							Else 
                                 If mIsYearlyFolioCheck Then
-                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate, "")
+                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, True, mFinYearStDate, "")
                                 Else
-                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, False, Nothing, "")
+                                    rsTable = AcObj.GetRangeOfRecordsForAcMstForChg(rsAT.Item("Code"), rsB.Item("Code"), 0, CheckTrnExists, Startdate, EndDate, FreeTransactionInPeriod, blnForPartyEffect, IIf(Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 14, True, False), DoNotCalcForStaff, mvarCustomerBasetype, False, Nothing, "")
                                 End If
                             End If
 						Else
@@ -118,7 +119,7 @@ Partial Public Class bChargeCalc
 							' Folio charges, other than 153, 154 and 9033, need transaction data
 							' built before the per-account calculation. This is done only for a
 							' full run.
-							If rsCM.Item("GroupCode") = 10 And rsCM.Item("ChargesNo") <> "153" And rsCM.Item("ChargesNo") <> "154" And rsCM.Item("ChargesNo") <> "9033" Then
+							If Not IsDBNull(rsCM.Item("GroupCode")) AndAlso rsCM.Item("GroupCode") = 10 And rsCM.Item("ChargesNo") <> "153" And rsCM.Item("ChargesNo") <> "154" And rsCM.Item("ChargesNo") <> "9033" Then
 								If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
 									' SQL uses a "##" global temp table. The name includes branch
 									' and account type so each pair gets its own table, which is
@@ -145,15 +146,14 @@ Partial Public Class bChargeCalc
 							mTotalMsg = "No. Of Records " & rsTable.Rows.IndexOf(rsAcDetRow).ToString & "\" & rsTable.Rows.Count
 							If StartChargeNo <> 9033 Then
 								' A periodical charge skips the check below. Otherwise, when
-								' IsCalForPeriodical is 1, control jumps to NextAcType. That
-								' leaves the remaining accounts and branches of this account type,
-								' the temp table drop and UpdateChgPaidDates.
+								' IsCalForPeriodical is 1, control leaves the account loop for this
+								' branch. The temp table is still dropped and the next branch follows.
 								If blnCalChgDate Then GoTo CalChegNow
-								If IsCalForPeriodical = 1 Then GoTo NextAcType
+								If IsCalForPeriodical = 1 Then Exit For
 							End If
 CalChegNow: 
 							vcSubPatNo = vcDefMstSubPatNo
-							If IsDBNull(rsCM.Item("GroupCode")) Or rsCM.Item("GroupCode") = 0 Then
+							If IsDBNull(rsCM.Item("GroupCode")) OrElse rsCM.Item("GroupCode") = 0 Then
 								vcSubPatNo = vcDefMstSubPatNo
 							ElseIf rsCM.Item("GroupCode") = 1 Then 
 								If Not IsDBNull(rsAcDetRow.Item("ClosingCharges")) Then vcSubPatNo = rsAcDetRow.Item("ClosingCharges")
@@ -206,6 +206,7 @@ CalChegNow:
 							End If
 							
 							RaiseEvent InfoMsg(rsAcDetRow.Item("Acno"))
+							intRowsBefore = If(rsFinalOutPut Is Nothing, 0, rsFinalOutPut.Rows.Count)
 							
 							If pForSingleAcNo = 0 Then
 								' YearlyFolio is passed only when the account query returned that
@@ -226,10 +227,10 @@ CalChegNow:
 							' rsFinalOutPut is never created in this method, so it must already
 							' exist when an account is reached.
 							If Not rsFinalOutPut.Columns.Contains("AcName") Then rsFinalOutPut.Columns.Add("AcName", GetType(System.String))
-							' This stamps the name onto the last output row. It relies on
-							' fCalculateChgForAcNo having just appended this account's row. With
-							' no rows, nothing is written.
-							If rsFinalOutPut.Rows.Count >= 1 Then rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
+							' This stamps the name onto the last output row, only when
+							' fCalculateChgForAcNo has just appended this account's row. With
+							' no new row, nothing is written.
+							If rsFinalOutPut.Rows.Count > intRowsBefore Then rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("AcName") = mvarAcName
 SkipThisCharge: 
 						Next 
 						If chgObj.DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
@@ -251,11 +252,11 @@ NextAcType:
 			RaiseEvent PrintData(tmpStr)
 			tmpStr = ""
 			msg = "Total Charges"
-			' The label is padded to end at column 79. The amount is right-aligned in 10 columns,
+			' The label is padded to end at column 79. The amount is right-aligned in at least 10 columns,
 			' so 1234.5 prints as three spaces and "1234.50".
 			tmpStr = Space(79 - Len(msg)) & Left(msg, 25) & " "
-			msg = Left(Format(mvarAcCloseTotalChg, "#####0.00"), 10)
-			tmpStr = tmpStr & Space(10 - Len(msg)) & Left(msg, 10) & " "
+			msg = Format(mvarAcCloseTotalChg, "#####0.00")
+			tmpStr = tmpStr & Space(Math.Max(0, 10 - Len(msg))) & msg & " "
 			RaiseEvent PrintData(tmpStr)
 			tmpStr = "----------------------------------------------------------------------------------------------------"
 			RaiseEvent PrintData(tmpStr)

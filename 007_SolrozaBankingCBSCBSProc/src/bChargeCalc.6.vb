@@ -61,11 +61,10 @@ Partial Public Class bChargeCalc
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
                         ' A per-unit rate charges every deposit, because Free is not deducted on
                         ' this path.
-                        lBlockNo = NoOfCashDeposit
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = NoOfCashDeposit * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
-                    ' When free units cover the whole count, no charge is made at all, not even
-                    ' Fixed or Minimum.
+                    ' When free units cover the whole count, no charge beyond a per-unit amount is
+                    ' made, not even Fixed or Minimum.
                     If lBlockNo > 0 Then
                         If IsDBNull(rsTempSlab.Item("Percentage")) OrElse rsTempSlab.Item("Percentage") <= 0 Then
                             If rsTempSlab.Item("BlockNo") > 0 Then
@@ -92,9 +91,9 @@ Partial Public Class bChargeCalc
                 End If
             End If
 
-            If IsCalForPeriodical = 1 Then
-                ' rsTempSlab is read without a check here, so a periodic run needs a matching
-                ' slab. CInt rounds a fractional count to the nearest even integer.
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
+                ' A periodic row is listed only when a slab matched. CInt rounds a fractional
+                ' count to the nearest even integer.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(NoOfCashDeposit), pAmt, rsTempSlab.Item("Fixed"), rsTempSlab.Item("Flat"), mFinalCharges, rsTempSlab.Item("PatternNo"), rsTempSlab.Item("SubPatternNo"), rsTempSlab.Item("Minimum"), rsTempSlab.Item("Maximum"))
                 With rsFinalOutPut
                     ' The slab details go into the last row of rsFinalOutPut, so no other row may
@@ -167,8 +166,7 @@ Partial Public Class bChargeCalc
                     ' Percentage apply to the withdrawn total. Free is not deducted on the
                     ' per-unit path.
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
-                        lBlockNo = lNoOfCashWithdrawal
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = lNoOfCashWithdrawal * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
                     If lBlockNo > 0 Then
                         If IsDBNull(rsTempSlab.Item("Percentage")) OrElse rsTempSlab.Item("Percentage") <= 0 Then
@@ -188,7 +186,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
                 ' PrintList takes Fixed, Flat, Minimum, Maximum and the pattern numbers from the
                 ' first slab row, not the matched one. The block below then overwrites the detail
                 ' columns with the matched slab's values.
@@ -244,8 +242,7 @@ Partial Public Class bChargeCalc
                         lBlockNo -= IIf(IsDBNull(rsTempSlab.Item("Free")), 0, rsTempSlab.Item("Free"))
                     End If
                     If rsTempSlab.Item("PerUnitCharge") > 0 Then
-                        lBlockNo = lNoOfCashWithdrawal
-                        mFinalCharges = lBlockNo * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
+                        mFinalCharges = lNoOfCashWithdrawal * IIf(IsDBNull(rsTempSlab.Item("PerUnitCharge")), 0, rsTempSlab.Item("PerUnitCharge"))
                     End If
                     If lBlockNo > 0 Then
                         ' With BlockNo 0 and Free 0, a total of 50000 at Percentage 0.5 gives 250.
@@ -267,7 +264,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso rsTempSlab IsNot Nothing Then
                 ' As with cash withdrawals, PrintList gets the first slab row's values. CInt
                 ' throws an overflow error for totals beyond the Integer range.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lNoOfCashWithdrawal), pAmt, pRsSlab.Rows(0).Item("Fixed"), pRsSlab.Rows(0).Item("Flat"), mFinalCharges, pRsSlab.Rows(0).Item("PatternNo"), pRsSlab.Rows(0).Item("SubPatternNo"), pRsSlab.Rows(0).Item("Minimum"), pRsSlab.Rows(0).Item("Maximum"))

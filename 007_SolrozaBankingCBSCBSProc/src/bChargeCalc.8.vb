@@ -38,7 +38,7 @@ Partial Public Class bChargeCalc
             ' Decimal is 0.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = Nothing
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = Nothing
             Else
                 lChgBaseType = pChgBaseType
@@ -49,7 +49,7 @@ Partial Public Class bChargeCalc
             If lLmtExpSeq <> -1 Then
                 ' A positive flat charge replaces the whole calculation, so Fixed, Minimum and
                 ' Maximum are not applied to it.
-                If Not IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Flat")) And pRsSlab.Rows(lLmtExpSeq - 1)("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Flat")) AndAlso pRsSlab.Rows(lLmtExpSeq - 1)("Flat") > 0 Then
                     lAmt = pRsSlab.Rows(lLmtExpSeq - 1)("Flat")
                 Else
                     ' With blocks, the quantity is the base divided by BlockNo, less Free blocks,
@@ -64,19 +64,18 @@ Partial Public Class bChargeCalc
                         ' Without blocks, Free is taken off in base units.
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Free")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("Free"))
                     End If
-                    ' A positive per-unit rate resets the quantity to the whole base, dropping
-                    ' both Free and BlockNo. Its amount survives only when Percentage is null or
-                    ' not positive and BlockNo is not positive; otherwise the next step overwrites
+                    ' A positive per-unit rate is taken on the whole base, dropping both Free
+                    ' and BlockNo. Its amount survives only when Percentage is null or not
+                    ' positive and BlockNo is not positive; otherwise the next step overwrites
                     ' it.
                     If pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("PerUnitCharge"))
                     End If
 
                     ' Fixed, Minimum and Maximum apply only inside this branch. A quantity of zero
                     ' or less returns 0, or the per-unit amount, unchanged.
                     If lQtyAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Percentage")) Or pRsSlab.Rows(lLmtExpSeq - 1)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("Percentage")) OrElse pRsSlab.Rows(lLmtExpSeq - 1)("Percentage") <= 0 Then
                             If pRsSlab.Rows(lLmtExpSeq - 1)("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(pRsSlab.Rows(lLmtExpSeq - 1)("BlockCharge")), 0, pRsSlab.Rows(lLmtExpSeq - 1)("BlockCharge"))
                             End If
@@ -100,7 +99,7 @@ Partial Public Class bChargeCalc
                 End If
 
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso lLmtExpSeq <> -1 Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, pRsSlab.Rows(lLmtExpSeq - 1)("Fixed"), pRsSlab.Rows(lLmtExpSeq - 1)("Flat"), lAmt, pRsSlab.Rows(lLmtExpSeq - 1)("PatternNo"), pRsSlab.Rows(lLmtExpSeq - 1)("SubPatternNo"), pRsSlab.Rows(lLmtExpSeq - 1)("Minimum"), pRsSlab.Rows(lLmtExpSeq - 1)("Maximum"))
                 ' These columns go into the last row of rsFinalOutPut, which is expected to be the
                 ' one PrintList has just written. This block must therefore stay right after that
@@ -142,7 +141,7 @@ Partial Public Class bChargeCalc
             ' so passing 0 cannot force a zero base.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
             Else
                 lChgBaseType = pChgBaseType
@@ -153,7 +152,7 @@ Partial Public Class bChargeCalc
             If llngLmtExpSeq <> -1 Then
                 lRowCol = pRsSlab.Rows(llngLmtExpSeq - 1)
 
-                If Not IsDBNull(lRowCol("Flat")) And lRowCol("Flat") > 0 Then
+                If Not IsDBNull(lRowCol("Flat")) AndAlso lRowCol("Flat") > 0 Then
                     lAmt = lRowCol("Flat")
                 Else
                     ' Free is counted in blocks when BlockNo is positive, and in base units
@@ -166,12 +165,11 @@ Partial Public Class bChargeCalc
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(lRowCol("Free")), 0, lRowCol("Free"))
                     End If
                     If lRowCol("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(lRowCol("PerUnitCharge")), 0, lRowCol("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(lRowCol("PerUnitCharge")), 0, lRowCol("PerUnitCharge"))
                     End If
 
                     If lQtyAmt > 0 Then
-                        If IsDBNull(lRowCol("Percentage")) Or lRowCol("Percentage") <= 0 Then
+                        If IsDBNull(lRowCol("Percentage")) OrElse lRowCol("Percentage") <= 0 Then
                             If lRowCol("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(lRowCol("BlockCharge")), 0, lRowCol("BlockCharge"))
                             End If
@@ -191,7 +189,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso llngLmtExpSeq <> -1 Then
                 Call PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, pRsSlab.Rows(llngLmtExpSeq - 1)("Fixed"), pRsSlab.Rows(llngLmtExpSeq - 1)("Flat"), lAmt, pRsSlab.Rows(llngLmtExpSeq - 1)("PatternNo"), pRsSlab.Rows(llngLmtExpSeq - 1)("SubPatternNo"), pRsSlab.Rows(llngLmtExpSeq - 1)("Minimum"), pRsSlab.Rows(llngLmtExpSeq - 1)("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lRowCol("EffFrom")
@@ -229,7 +227,7 @@ Partial Public Class bChargeCalc
             ' pStartDt to pEndDt.
             If IsNothing(pChgBaseType) Then
                 lChgBaseType = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lChgBaseType = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
             Else
                 lChgBaseType = pChgBaseType
@@ -240,7 +238,7 @@ Partial Public Class bChargeCalc
 
             If llngLmtExpSeq <> -1 Then
                 lcolRow = pRsSlab.Rows(llngLmtExpSeq - 1)
-                If Not IsDBNull(lcolRow("Flat")) And lcolRow("Flat") > 0 Then
+                If Not IsDBNull(lcolRow("Flat")) AndAlso lcolRow("Flat") > 0 Then
                     lAmt = lcolRow("Flat")
                 Else
                     ' Free is counted in blocks when BlockNo is positive, and in withdrawals
@@ -253,11 +251,10 @@ Partial Public Class bChargeCalc
                         lQtyAmt = lQtyAmt - IIf(IsDBNull(lcolRow("Free")), 0, lcolRow("Free"))
                     End If
                     If lcolRow("PerUnitCharge") > 0 Then
-                        lQtyAmt = lChgBaseType
-                        lAmt = lQtyAmt * IIf(IsDBNull(lcolRow("PerUnitCharge")), 0, lcolRow("PerUnitCharge"))
+                        lAmt = lChgBaseType * IIf(IsDBNull(lcolRow("PerUnitCharge")), 0, lcolRow("PerUnitCharge"))
                     End If
                     If lQtyAmt > 0 Then
-                        If IsDBNull(lcolRow("Percentage")) Or lcolRow("Percentage") <= 0 Then
+                        If IsDBNull(lcolRow("Percentage")) OrElse lcolRow("Percentage") <= 0 Then
                             If lcolRow("BlockNo") > 0 Then
                                 lAmt = lQtyAmt * IIf(IsDBNull(lcolRow("BlockCharge")), 0, lcolRow("BlockCharge"))
                             End If
@@ -277,7 +274,7 @@ Partial Public Class bChargeCalc
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso llngLmtExpSeq <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, lChgBaseType, pAmt, lcolRow("Fixed"), lcolRow("Flat"), lAmt, lcolRow("PatternNo"), lcolRow("SubPatternNo"), lcolRow("Minimum"), lcolRow("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lcolRow("EffFrom")

@@ -237,6 +237,7 @@ Partial Public Class bChargeCalcARS
                 If Not (IsDBNull(lRS.Rows(0).Item("Exempted")) = True) Then
                     If lRS.Rows(0).Item("Exempted") = 1 Then
                         GetRunTimeChgForPatternSubPattern = lChgAmount
+                        Exit Function
                     End If
                 End If
             End If
@@ -310,7 +311,7 @@ Partial Public Class bChargeCalcARS
                     lSlabRow = lNewRS.Rows(lSlabNo - 1)
                     ' The Flat rate, times pNoofBook when that is nonzero, skips Fixed, the
                     ' percentage and the Minimum/Maximum limits.
-                    If Not (IsDBNull(lSlabRow.Item("Flat")) = True) And _
+                    If Not (IsDBNull(lSlabRow.Item("Flat")) = True) AndAlso _
                         lSlabRow.Item("Flat") > 0 Then
 
                         ' A zero pNoofBook means a single charge, not a zero charge.
@@ -333,14 +334,13 @@ Partial Public Class bChargeCalcARS
 
 
                         If lSlabRow.Item("PerUnitCharge") > 0 Then
-                            ' When PerUnitCharge is positive, the count is reset to the raw slab
-                            ' value, so Free is not deducted from the per-unit amount or from
-                            ' anything computed after this.
-                            lBlkNo = lSlab
+                            ' When PerUnitCharge is positive, the per-unit amount is taken on the
+                            ' raw slab value, so Free is not deducted from it. The block count
+                            ' above is kept for the steps after this.
                             If pNoofBook <> 0 Then
-                                lChgAmount = pNoofBook * lBlkNo * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
+                                lChgAmount = pNoofBook * lSlab * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
                             Else
-                                lChgAmount = lBlkNo * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
+                                lChgAmount = lSlab * IIf(IsDBNull(lSlabRow.Item("PerUnitCharge")) = True, 0, lSlabRow.Item("PerUnitCharge"))
                             End If
 
                         End If
@@ -350,7 +350,7 @@ Partial Public Class bChargeCalcARS
                         ' Otherwise the per-unit amount, or zero, is kept.
                         If lBlkNo > 0 Or pGetFixednFlatOnly = True Then
                             If IsDBNull(lSlabRow.Item("Percentage")) = True _
-                            Or lSlabRow.Item("Percentage") <= 0 Then
+                            OrElse lSlabRow.Item("Percentage") <= 0 Then
                                 If lSlabRow.Item("BlockNo") > 0 Then
                                     lBlkNo = Ceil(lBlkNo, 1)
                                     lChgAmount = lBlkNo * IIf(IsDBNull(lSlabRow.Item("BlockCharge")) = True, 0, lSlabRow.Item("BlockCharge"))

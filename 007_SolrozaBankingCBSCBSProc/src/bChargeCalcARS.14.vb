@@ -73,8 +73,9 @@ Partial Public Class bChargeCalcARS
 
                 ' Only the first matching row supplies the pattern and the PL account.
                 brgrade = rsBrLedger.Rows(0).Item("PatternNo")
-                pPLAcno = CDbl(rsBrLedger.Rows(0).Item("PLAcNo"))
+                pPLAcno = CDbl(IIf(IsDBNull(rsBrLedger.Rows(0).Item("PLAcNo")), 0, rsBrLedger.Rows(0).Item("PLAcNo")))
                 rsPatSubPatSlabs = vCalData.GetPatSubPatSlabs(brgrade, CStr(pSubPatNo))
+                vStr = pSubPatNo & ""
                 rsPatSubTypeRule = vCalData.GetPatSubPatTypeRule(brgrade, vStr, vChgCalBasis, vFixedChgRate, vApplyAmtType, vFreq)
 
                 ' These values are read from row 0 of the rule table, so at least one rule row
@@ -83,7 +84,7 @@ Partial Public Class bChargeCalcARS
                 vBaseType = rsPatSubTypeRule.Rows(0).Item("BaseType")
                 vToDate = CDate(pTrnDate)
                 vFromDate = CDate(pTrnDate)
-2:              If (IsDBNull(rsBrLedger.Rows(0).Item("Frequency")) Or rsBrLedger.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
+2:              If (IsDBNull(rsBrLedger.Rows(0).Item("Frequency")) OrElse rsBrLedger.Rows(0).Item("Frequency") = 1) And IsCalForPeriodical = 1 Then
                     vBal = 0
                     GoTo ErrLine
                 End If

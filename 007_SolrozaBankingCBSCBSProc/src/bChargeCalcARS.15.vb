@@ -125,11 +125,10 @@ Partial Public Class bChargeCalcARS
 
             '****** SLAB DEPENDENT COMMISSION ******
             If mDBData.Rows(0).Item("PerUnitCharge") > 0 Then
-                ' Per-unit charging resets the units to the whole amount, so blocks and free
-                ' units are ignored: 1000 at 0.01 per unit gives 10. A percentage or block
+                ' Per-unit charging is taken on the whole amount, so blocks and free units
+                ' are ignored: 1000 at 0.01 per unit gives 10. A percentage or block
                 ' charge below still replaces this when units are positive.
-                mSearchDate = mCommSlab
-                mCommToPayFix = mSearchDate * IIf(IsDBNull(mDBData.Rows(0).Item("PerUnitCharge")), 0, mDBData.Rows(0).Item("PerUnitCharge"))
+                mCommToPayFix = mCommSlab * IIf(IsDBNull(mDBData.Rows(0).Item("PerUnitCharge")), 0, mDBData.Rows(0).Item("PerUnitCharge"))
             End If
 
             ' The rate, the fixed charge and the limits apply only while chargeable units
@@ -251,6 +250,7 @@ Partial Public Class bChargeCalcARS
             If Not mPatSubType Is Nothing Then
                 If mPatSubType.Rows.Count <> 0 AndAlso Not (IsDBNull(mPatSubType.Rows(0).Item("Exempted"))) AndAlso mPatSubType.Rows(0).Item("Exempted") = 1 Then
                     GetRunTimeCommForDailyDep = 0
+                    Exit Function
                 End If
             End If
 
@@ -299,7 +299,7 @@ Partial Public Class bChargeCalcARS
                     RetRow = fFindSlabOnAmt(pSlabValue, mSearchDate, _
                                                  mPatSubPatSlabs, True)
 
-                    GetRunTimeCommForDailyDep = 6
+                    GetRunTimeCommForDailyDep = 0
 
                 Case Else
                     bApplyDeposit = False
@@ -332,12 +332,14 @@ Partial Public Class bChargeCalcARS
                     'WHETHER FLAT AMT/PERCENTILE
                     'NOT USING row.Item("Field") in comparision since it will compare the value not the field
                     mCommToPayFix = mPatSubPatSlabs.Rows(0).Item("Flat")
+                    mGrandTotalComm = mGrandTotalComm + mCommToPayFix
                 Else
                     ' mSlabStart is reused as a row counter here, and the value returned by
                     ' GetPatSubPatTypeRule is overwritten.
                     mSlabStart = 0
                     For Each mRowSlab As DataRow In mPatSubPatSlabs.Rows
                         mSlabStart = mSlabStart + 1
+                        mCommToPayFix = 0
 
                         'If Above the Slab，then the Commission value should be equal the field "mCommSlab",this may be less than "SlabHigh"
                         If mSlabValue > mRowSlab("SlabTo") Then
@@ -348,6 +350,9 @@ Partial Public Class bChargeCalcARS
                             mCommSlab = (mRowSlab("SlabTo") - mRowSlab("SlabFrom")) + 1
                         Else
                             mCommSlab = (mSlabValue - mRowSlab("SlabFrom")) + 1
+                        End If
+                        If mCommSlab < 0 Then
+                            mCommSlab = 0
                         End If
 
                         '****** SLAB BASED COMM ******
@@ -370,8 +375,7 @@ Partial Public Class bChargeCalcARS
                         If mRowSlab("PerUnitCharge") > 0 Then
                             ' Per-unit charging uses the slab's whole unit count, ignoring
                             ' blocks and free units.
-                            mFromAmount = mCommSlab
-                            mCommToPayFix = mFromAmount * IIf(IsDBNull(mRowSlab("PerUnitCharge")), 0, mRowSlab("PerUnitCharge"))
+                            mCommToPayFix = mCommSlab * IIf(IsDBNull(mRowSlab("PerUnitCharge")), 0, mRowSlab("PerUnitCharge"))
                         End If
 
                         ' For a slab that starts above the value, the count is zero or less,

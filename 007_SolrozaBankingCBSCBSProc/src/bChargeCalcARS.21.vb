@@ -128,7 +128,7 @@ Partial Public Class bChargeCalcARS
                                         mTaxPercent = IIf(IsDBNull(DR1("Rate")), 0, DR1("Rate"))
                                         mTaxExemPer = IIf(IsDBNull(DR1("Exemption")), 0, DR1("Exemption"))
 
-                                        If mTaxPercent > 0 Then
+                                        If mTaxPercent > 0 And mPercentage > 0 Then
 
                                             'Service Tax Calculation And Deduct Data
 
@@ -148,7 +148,7 @@ Partial Public Class bChargeCalcARS
 
                                         End If
                                         'Service Tax Calculation with Exemption %
-                                        If mTaxExemPer > 0 And mTaxPercent > 0 Then
+                                        If mTaxExemPer > 0 And mTaxPercent > 0 And mPercentage > 0 Then
                                             ' The exempt part comes off both the add-on line and
                                             ' the running total. For example, a 50% exemption on
                                             ' an add-on of 20 leaves 10.
@@ -246,7 +246,7 @@ Partial Public Class bChargeCalcARS
 
                 ' A positive flat amount is the whole charge, and Fixed, Minimum and Maximum are
                 ' not applied to it.
-                If Not IsDBNull(dr("Flat")) And dr("Flat") > 0 Then
+                If Not IsDBNull(dr("Flat")) AndAlso dr("Flat") > 0 Then
                     FChGForCashDepositForAmount = dr("Flat")
 
                 Else
@@ -269,14 +269,13 @@ Partial Public Class bChargeCalcARS
                     If dr("PerUnitCharge") > 0 Then
                         ' The per-unit charge uses the full amount and ignores Free. A percentage,
                         ' or a block size with no percentage, replaces it below.
-                        mTAmt = pAmt
-                        FChGForCashDepositForAmount = (mTAmt * IIf(IsDBNull(dr("PerUnitCharge")), 0, dr("PerUnitCharge")))
+                        FChGForCashDepositForAmount = (pAmt * IIf(IsDBNull(dr("PerUnitCharge")), 0, dr("PerUnitCharge")))
 
                     End If
 
                     If mTAmt > 0 Then
 
-                        If IsDBNull(dr("Percentage")) Or dr("Percentage") <= 0 Then
+                        If IsDBNull(dr("Percentage")) OrElse dr("Percentage") <= 0 Then
 
                             If dr("BlockNo") > 0 Then
                                 FChGForCashDepositForAmount = mTAmt * IIf(IsDBNull(dr("BlockCharge")), 0, dr("BlockCharge"))
@@ -314,7 +313,7 @@ Partial Public Class bChargeCalcARS
                     End If
                 End If
             End If
-            If IsCalForPeriodical = 1 Then
+            If IsCalForPeriodical = 1 AndAlso spos <> -1 Then
 
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(mNoOfTrn), pAmt,
                           CDec(dr("Fixed")), CDec(dr("Flat")), FChGForCashDepositForAmount, CStr(dr("PatternNo")),
@@ -459,7 +458,7 @@ Partial Public Class bChargeCalcARS
         Dim f As Double
         f = Int(x * Factor)
         ' For Factor 1, x = 2.3 gives 3 and x = -2.3 gives -2, and a whole x returns unchanged.
-        Ceil = (f + IIf(x = f, 0, 1)) / Factor
+        Ceil = (f + IIf(x * Factor = f, 0, 1)) / Factor
     End Function
 
 End Class

@@ -71,7 +71,7 @@ Partial Public Class bChargeCalcARS
                 ' With no usable base the base is 0. In that case only a slab with Flat above zero
                 ' yields a charge, as long as Free is not negative.
                 lvarChgBaseType = 0
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarChgBaseType = 0
             Else
                 lvarChgBaseType = pChgBaseType
@@ -84,7 +84,7 @@ Partial Public Class bChargeCalcARS
 
                 'If slab is found(ie. There is a match)
 
-                If Not IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Flat")) And pRsSlab.Rows(lvarSlabLevel - 1)("Flat") > 0 Then
+                If Not IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Flat")) AndAlso pRsSlab.Rows(lvarSlabLevel - 1)("Flat") > 0 Then
 
                     'If Flat value(Means Fixed Value) has given
                     lvarChg = pRsSlab.Rows(lvarSlabLevel - 1)("Flat") 'Flat charge what given
@@ -110,12 +110,11 @@ Partial Public Class bChargeCalcARS
 
                     ''If PerUnt value has given'''
                     If pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge") > 0 Then
-                        ' A per-unit rate resets the base to the full unreduced value, so blocks
-                        ' and Free are ignored. For example, 5 units at a PerUnitCharge of 20 give
+                        ' A per-unit rate is taken on the full unreduced value, so blocks and
+                        ' Free are ignored. For example, 5 units at a PerUnitCharge of 20 give
                         ' 100. This result stands only when the slab has no Percentage and no
                         ' BlockNo; otherwise the branch below replaces it.
-                        lvarChgBase = lvarChgBaseType
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarChgBaseType) * IIf(IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge")), 0, pRsSlab.Rows(lvarSlabLevel - 1)("PerUnitCharge"))
                     End If
 
 
@@ -125,7 +124,7 @@ Partial Public Class bChargeCalcARS
                     If lvarChgBase > 0 Then
 
                         '''If Percentage Value Has Given
-                        If IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Percentage")) Or pRsSlab.Rows(lvarSlabLevel - 1)("Percentage") <= 0 Then
+                        If IsDBNull(pRsSlab.Rows(lvarSlabLevel - 1)("Percentage")) OrElse pRsSlab.Rows(lvarSlabLevel - 1)("Percentage") <= 0 Then
                             If pRsSlab.Rows(lvarSlabLevel - 1)("BlockNo") > 0 Then
                                 ' Blocks are not rounded. With 10500 / BlockNo 1000 = 10.5 and
                                 ' Free 2, that leaves 8.5 blocks, and 8.5 × BlockCharge 50 = 425.
@@ -166,7 +165,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 ' The base is rounded to an integer only for the listing. The charge itself was
                 ' worked out on the unrounded base.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarChgBaseType), pAmt, pRsSlab.Rows(lvarSlabLevel - 1)("Fixed"), pRsSlab.Rows(lvarSlabLevel - 1)("Flat"), lvarChg, pRsSlab.Rows(lvarSlabLevel - 1)("PatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("SubPatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("Minimum"), pRsSlab.Rows(lvarSlabLevel - 1)("Maximum"))
@@ -226,7 +225,7 @@ Partial Public Class bChargeCalcARS
                 ' A supplied non-zero base skips the lookup. Nothing, DBNull and 0 all fall back
                 ' to the unused limit for pStartDt to pEndDt.
                 lvarChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarChgBaseType = GetUnUtilisedLmtForPeriod(pAcNo, pBranchCode, pStartDt, pEndDt)
             Else
                 lvarChgBaseType = pChgBaseType
@@ -244,7 +243,7 @@ Partial Public Class bChargeCalcARS
                 lvarRsSlab = pRsSlab.Rows(lvarSlabLevel - 1)
 
                 'If Flat value(Means Fixed Value) has given
-                If Not IsDBNull(lvarRsSlab("Flat")) And lvarRsSlab("Flat") > 0 Then
+                If Not IsDBNull(lvarRsSlab("Flat")) AndAlso lvarRsSlab("Flat") > 0 Then
                     lvarChg = lvarRsSlab("Flat")
                 Else
 
@@ -267,8 +266,7 @@ Partial Public Class bChargeCalcARS
 
                     If lvarRsSlab("PerUnitCharge") > 0 Then
                         'If PerUnt value has given
-                        lvarChgBase = lvarChgBaseType
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarChgBaseType) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
                     End If
 
 
@@ -278,7 +276,7 @@ Partial Public Class bChargeCalcARS
 
                         'If Percentage value has given
 
-                        If IsDBNull(lvarRsSlab("Percentage")) Or lvarRsSlab("Percentage") <= 0 Then
+                        If IsDBNull(lvarRsSlab("Percentage")) OrElse lvarRsSlab("Percentage") <= 0 Then
 
                             If lvarRsSlab("BlockNo") > 0 Then
                                 'Calculated Charge
@@ -320,7 +318,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarChgBaseType), pAmt, pRsSlab.Rows(lvarSlabLevel - 1)("Fixed"), pRsSlab.Rows(lvarSlabLevel - 1)("Flat"), lvarChg, pRsSlab.Rows(lvarSlabLevel - 1)("PatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("SubPatternNo"), pRsSlab.Rows(lvarSlabLevel - 1)("Minimum"), pRsSlab.Rows(lvarSlabLevel - 1)("Maximum"))
                 With rsFinalOutPut
                     .Rows(.Rows.Count - 1)("EffFrom") = lvarRsSlab("EffFrom")
@@ -372,7 +370,7 @@ Partial Public Class bChargeCalcARS
                 ' Nothing, DBNull and 0 all trigger the count. Any other supplied value is used as
                 ' the count, even a non-whole one.
                 lvarNoOfCashWthDrl = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
-            ElseIf IsDBNull(pChgBaseType) Or pChgBaseType = 0 Then
+            ElseIf IsDBNull(pChgBaseType) OrElse pChgBaseType = 0 Then
                 lvarNoOfCashWthDrl = FindNoOfCashWithdrawals(pAcNo, pStartDt, pEndDt)
             Else
                 lvarNoOfCashWthDrl = pChgBaseType
@@ -388,7 +386,7 @@ Partial Public Class bChargeCalcARS
                 lvarRsSlab = pRsSlab.Rows(lvarSlabLevel - 1)
 
                 'If Flat value(Means Fixed Value) has given
-                If Not IsDBNull(lvarRsSlab("Flat")) And lvarRsSlab("Flat") > 0 Then
+                If Not IsDBNull(lvarRsSlab("Flat")) AndAlso lvarRsSlab("Flat") > 0 Then
                     lvarChg = lvarRsSlab("Flat")
                 Else
 
@@ -415,17 +413,16 @@ Partial Public Class bChargeCalcARS
                     If lvarRsSlab("PerUnitCharge") > 0 Then
 
                         ' The per-unit charge uses all withdrawals, free ones included.
-                        lvarChgBase = lvarNoOfCashWthDrl
 
                         'If PerUnt value has given
-                        lvarChg = System.Convert.ToDouble(lvarChgBase) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
+                        lvarChg = System.Convert.ToDouble(lvarNoOfCashWthDrl) * IIf(IsDBNull(lvarRsSlab("PerUnitCharge")), 0, lvarRsSlab("PerUnitCharge"))
                     End If
 
 
                     If lvarChgBase > 0 Then
 
                         'If Percentage value has given
-                        If IsDBNull(lvarRsSlab("Percentage")) Or lvarRsSlab("Percentage") <= 0 Then
+                        If IsDBNull(lvarRsSlab("Percentage")) OrElse lvarRsSlab("Percentage") <= 0 Then
 
                             'Calculated Charge
                             If lvarRsSlab("BlockNo") > 0 Then
@@ -467,7 +464,7 @@ Partial Public Class bChargeCalcARS
 
             End If
 
-            If Me.IsCalForPeriodical = 1 Then
+            If Me.IsCalForPeriodical = 1 AndAlso lvarSlabLevel <> -1 Then
                 ' This listing reads lvarRsSlab directly instead of indexing pRsSlab again.
                 PrintList(pAcNo, mvarAcName, mvarOpDt, CInt(lvarNoOfCashWthDrl), pAmt, lvarRsSlab("Fixed"), lvarRsSlab("Flat"), lvarChg, lvarRsSlab("PatternNo"), lvarRsSlab("SubPatternNo"), lvarRsSlab("Minimum"), lvarRsSlab("Maximum"))
                 With rsFinalOutPut
