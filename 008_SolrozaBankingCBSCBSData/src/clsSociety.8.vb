@@ -72,6 +72,8 @@ Partial Public Class clsSociety
                     ' mFromDate and mToDate are Object and must convert with CDate. If they don't,
                     ' the exception is wrapped by the Catch below.
                     CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtSelection1"), TextObject).Text = "MemberType : Nominal Date From : " & CDate(mFromDate).ToString("dd/MM/yyyy") & " To " & CDate(mToDate).ToString("dd/MM/yyyy")
+                Else
+                    Return Nothing
                 End If
             Else
                 If mReportId = 1 Then
@@ -91,7 +93,7 @@ Partial Public Class clsSociety
                 Else
                     StrSQL = " Select Distinct 0 as AcNo, 0 as AcType,'' as AlphaCode,C.Code as CustNo,C.Name,C.MemberNo as Number," & _
                         "C.MemberShipDate as NMDate,C.MemberFees as NMFees,C.RefAcNo as RefAcNo,n.code as CType,'' as accountname  " & _
-                        " from Accounts A,AccountType T,Customer C  Where A.CustNo = C.Code and C.MemberType = N.Code and A.AcType = T.Code and " & GetIsNullForSQL() & "(A.Status,0) <> 9 "
+                        " from Accounts A,AccountType T,MemberType N,Customer C  Where A.CustomerNumber = C.Code and C.MemberType = N.Code and A.AcType = T.Code and " & GetIsNullForSQL() & "(A.Status,0) <> 9 "
 
                     StrSQL = StrSQL & " and C.MemberType  = 2"
                     StrSQL = StrSQL & " and C.MemberShipDate >='" & GetDateStringForSQL(mFromDate, False) & "'"
@@ -108,8 +110,9 @@ Partial Public Class clsSociety
                 ' Template 11023 holds two layouts. Section set 1 is the account-type list and set
                 ' 2 is the member register. Exactly one pair is shown, and the "Type" formula is
                 ' set to match, 0 or 1.
-                If rptObj.GetReport(11023, EnumClass.RptFileTypeEnum.CrystalReport, True) Then  'Loan A/C System 2010series
-                    rptObj.m_Report.Database.Tables(0).SetDataSource(dtTemp)
+                If rptObj.GetReport(11023, EnumClass.RptFileTypeEnum.CrystalReport, True) = False Then Return Nothing 'Loan A/C System 2010series
+                rptObj.m_Report.Database.Tables(0).SetDataSource(dtTemp)
+                If mReportId = 1 Then
                     rptObj.m_Report.ReportDefinition.Sections("PageHeaderSection1").SectionFormat.EnableSuppress = False
                     rptObj.m_Report.ReportDefinition.Sections("DetailSection1").SectionFormat.EnableSuppress = False
                     rptObj.m_Report.ReportDefinition.Sections("PageHeaderSection2").SectionFormat.EnableSuppress = True
@@ -235,7 +238,7 @@ Partial Public Class clsSociety
                     StrSQL = "Select d.Depositnumber,D.AcNo as AcNo,A.Name,D.DepositAmount,C.Sex,D.Scheme," & _
                                      "T.AlphaCode,T.code,T.AccountName " & _
                                      "from DepositMaster D,Customer C,AccountType T, Accounts A " & _
-                                      " Where A.Acno = D.Acno and A.CustomerNumber = C.Code And D.Scheme = T.Code And " & GetIsNullForSQL() & "(D.Status,0) <> 9 and C.BaseType in (6)" & _
+                                      " Where A.Acno = D.Acno and A.CustomerNumber = C.Code And D.Scheme = T.Code And " & GetIsNullForSQL() & "(D.Status,0) <> 9 and T.BaseType in (6)" & _
                                        " and d.depositdate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "'"
 
                 End If
@@ -366,7 +369,7 @@ Partial Public Class clsSociety
                 If rptObj.GetReport(11028, EnumClass.RptFileTypeEnum.CrystalReport, True) = False Then Return Nothing
             End If
             rptObj.m_Report.Database.Tables(0).SetDataSource(dtTemp)
-            CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Premises Register As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")
+            CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Gender Wise Deposit Register As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
             CType(rptObj.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between " & mFromDate.ToString("dd/MM/yyyy") & " - " & mToDate.ToString("dd/MM/yyyy")
