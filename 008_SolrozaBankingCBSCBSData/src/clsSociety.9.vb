@@ -306,7 +306,7 @@ Partial Public Class clsSociety
                 SQLStr = "select c.alphacode as AcType,c.accountname,b.acno as Acno,b.name as PartyName, " & _
                             " a.permintdetails, a.KeyNo, a.KeyReleaseDate, a.keyrecvdate, a.vehicleType, a.vehicleNumber " & _
                             " from vehiclesecurity a, accounts b, accounttype c " & _
-                            "Where a.acno = b.acno And b.AcType = c.code  and " & GetIsNullForSQL() & "(b.status,0)<>9 and a.keyrecvdate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' and " & GetIsNullForSQL() & "(a.keyno,'')<>'' order by a.acno"
+                            "Where a.acno = b.acno And b.AcType = c.code  and " & GetIsNullForSQL() & "(b.status,0)<>9 and a.keyrecvdate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' and " & GetIsNullForSQL() & "(a.keyno,'')<>'' and a.acno between " & mFromNo & " and " & mToNo & " order by a.acno"
             Else
                 SQLStr = "select c.alphacode as AcType,c.accountname,b.acno as Acno,b.name as PartyName, " & _
                 " a.permintdetails, a.KeyNo, a.KeyReleaseDate,a.keyrecvdate,a.vehicleType,a.VehicleNumber " & _
