@@ -50,8 +50,8 @@ Partial Public Class clsSociety
                             " count(*) as NoOfAc, sum(DepositAmount) as DepositAmount," & _
                              "'period from " & dt1.Rows(I - 1)("fromRange") & " " & dt1.Rows(I - 1)("Period") & " to " & dt1.Rows(I)("fromRange") & " " & dt1.Rows(I)("Period") & "' as period " & _
                              " from depositmaster where status <> 9 " & _
-                             " and (PeriodMonth * 30 + perioddays) between " _
-                             & dt.Rows(I - 1)(0) & " and  " _
+                             " and (PeriodMonth * 30 + perioddays) > " _
+                             & dt.Rows(I - 1)(0) & " and (PeriodMonth * 30 + perioddays) <= " _
                               & dt.Rows(I)(0)
                     End If
                 Next
@@ -68,7 +68,7 @@ Partial Public Class clsSociety
             End If
 
             GetDCBPeriodWiseDeposit = objCall.m_Report
-            blnData = True
+            blnData = (dt1.Rows.Count > 0)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPeriodWiseDeposit", g_modName, True)
@@ -209,13 +209,12 @@ Partial Public Class clsSociety
                     Else
                         objCall.m_Report.ReportDefinition.Sections("Section3").SectionFormat.EnableSuppress = True
                     End If
-
+                    CType(objCall.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
+                    CType(objCall.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Recovery Advancement and Balance Statement during : '" & GetDateStringForSQL(mFromDate, False) & "' To '" & GetDateStringForSQL(mToDate, False) & "'"
                 End If
             End If
-            CType(objCall.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-            CType(objCall.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Recovery Advancement and Balance Statement during : '" & GetDateStringForSQL(mFromDate, False) & "' To '" & GetDateStringForSQL(mToDate, False) & "'"
             GetDCBComponenetList = objCall.m_Report
-            blnData = True
+            blnData = (test.Rows.Count > 0)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
@@ -251,7 +250,8 @@ Partial Public Class clsSociety
                         "  Product= abs(A.InterestRate) * abs(" & GetIsNullForSQL() & "(A.DepositAmount,0)-" & GetIsNullForSQL() & "(A.Partwithdrawal,0)) " & _
                         " From DepositMaster A,AccountType T, Accounts A1 " & _
                         " Where A1.Actype = T.Code And A.Depositamount <>0  and A.acno = A1.acno  " & _
-                        " and InterestRate<>0  And a.Status <> 9 and A1.status<>9  "
+                        " and InterestRate<>0  And a.Status <> 9 and A1.status<>9  " & _
+                        " and T.code in (" & mAcType & " ) "
                 ElseIf DBType = 2 Then
                     mSql = "  Select T.Code, T.AccountName as Account,    "
                     mSql = mSql & " abs(crp.rate1) as IntRateDr, abs(c.Clearbalance) as RBal,    "
@@ -267,6 +267,7 @@ Partial Public Class clsSociety
                     mSql = mSql & " From DepositMaster A,AccountType T, Accounts A1  "
                     mSql = mSql & " Where A1.Actype = T.Code And A.Depositamount <>0  and A.acno = A1.acno   "
                     mSql = mSql & " and InterestRate<>0  And a.Status <> 9 and A1.status<>9 "
+                    mSql = mSql & " and T.code in (" & mAcType & ")  "
                 End If
             End If
             dt = OpenDataTable(mSql, "", True)
@@ -280,7 +281,7 @@ Partial Public Class clsSociety
             End If
 
             GetDCBRateWiseProduct = objCall.m_Report
-            blnData = True
+            blnData = (dt.Rows.Count > 0)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
