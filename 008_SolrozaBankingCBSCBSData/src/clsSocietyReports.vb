@@ -269,10 +269,10 @@ Partial Public Class clsSociety
 
                     mReport.m_Report.Database.Tables(0).SetDataSource(dt)
 
-                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Surety Register For Loan As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")
+                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Expenditure Register From " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                     DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Customer No Between " & mFromNo & " - " & mToNo
+                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Expense Head Between " & mFromNo & " - " & mToNo
 
                     GetExpenditureRegister = mReport.m_Report
                     blnData = True
@@ -283,10 +283,10 @@ Partial Public Class clsSociety
 
                     mReport.m_Report.Database.Tables(0).SetDataSource(dt)
 
-                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Surety Register For Loan As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")
+                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Expenditure Register From " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                     DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Customer No Between " & mFromNo & " - " & mToNo
+                    DirectCast(mReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Expense Head Between " & mFromNo & " - " & mToNo
 
                     GetExpenditureRegister = mReport.m_Report
                     blnData = True
