@@ -225,10 +225,11 @@ Public Class clsSynodexReport
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(objRep.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Performa for Monthly Statement of Recovery for the month of " & MonthName(mDate.Month)
-                ' Labels follow mDate.Year. For a date in June 2024 they read "01.04.2024" and
-                ' "March -2024".
-                CType(objRep.m_Report.ReportDefinition.ReportObjects("txtTotalrecovery"), TextObject).Text = "Total Recovery camps Organised from 01.04." & mDate.Year.ToString + " to the end of this month."
-                CType(objRep.m_Report.ReportDefinition.ReportObjects("txtTarget"), TextObject).Text = "Target for Recovery upto March -" & mDate.Year.ToString
+                ' Labels follow the year in which the April-March financial year of mDate starts.
+                ' For a date in June 2024 they read "01.04.2024" and "March -2024".
+                Dim mFinYear As Integer = If(mDate.Month < 4, mDate.Year - 1, mDate.Year)
+                CType(objRep.m_Report.ReportDefinition.ReportObjects("txtTotalrecovery"), TextObject).Text = "Total Recovery camps Organised from 01.04." & mFinYear.ToString + " to the end of this month."
+                CType(objRep.m_Report.ReportDefinition.ReportObjects("txtTarget"), TextObject).Text = "Target for Recovery upto March -" & mFinYear.ToString
                 GetRecoveryPerformaReport = objRep.m_Report
                 blnData = True
             End If
