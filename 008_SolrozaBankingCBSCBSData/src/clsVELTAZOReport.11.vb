@@ -76,16 +76,16 @@ Partial Public Class clsVELTAZOReport
                 sqlstr = "Select ItemNature,BillNo,BillDate,TotalValue From ConsumerLoanSecurity Where ACno = " & drwRow("AcNo")
                 objTabSec = OpenDataTable(sqlstr, objTabSec, "", True)
                 If objTabSec.Rows.Count > 0 Then
-                    strPro = "Item Nat.= " & IIf(IsDBNull(objTabSec.Rows(0).Item(0).Value), "", objTabSec.Rows(0).Item(0)) & "- Total Value = " & IIf(IsDBNull(objTabSec.Rows(0).Item(3)), "", objTabSec.Rows(0).Item(3))
+                    strPro = "Item Nat.= " & IIf(IsDBNull(objTabSec.Rows(0).Item(0)), "", objTabSec.Rows(0).Item(0)) & "- Total Value = " & IIf(IsDBNull(objTabSec.Rows(0).Item(3)), "", objTabSec.Rows(0).Item(3))
                     strval = "Bill No = " & IIf(IsDBNull(objTabSec.Rows(0).Item(1)), "", objTabSec.Rows(0).Item(1))
-                    strMrkval = "Tot Val.= " & IIf(IsDBNull(objTabSec.Rows(0).Item(2)), "", objTabSec.Rows(0).Item(2))
+                    strMrkval = "Bill Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(2)), "", objTabSec.Rows(0).Item(2))
                 Else
                     sqlstr = "Select Description,Qty,GrossWeight,Netweight,MArketVAlue,TotalVAlue From GOLDSECURITY Where ACno = " & drwRow("AcNo")
                     objTabSec = OpenDataTable(sqlstr, objTabSec, "", True)
                     If objTabSec.Rows.Count > 0 Then
-                        strPro = objTabSec.Rows(0).Item(0).Name & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(0).Value), "", objTabSec.Rows(0).Item(0).Value)
-                        strval = objTabSec.Rows(0).Item(1).Name & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(1).Value), "", objTabSec.Rows(0).Item(1).Value) & "-" & objTabSec.Rows(0).Item(2).Name & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(2).Value), "", objTabSec.Rows(0).Item(2).Value)
-                        strMrkval = objTabSec.Rows(0).Item(4).Name & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(4).Value), "", objTabSec.Rows(0).Item(4).Value) & "-" & objTabSec.Rows(0).Item(5).Name & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(5).Value), "", objTabSec.Rows(0).Item(5).Value)
+                        strPro = objTabSec.Columns(0).ColumnName & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(0)), "", objTabSec.Rows(0).Item(0))
+                        strval = objTabSec.Columns(1).ColumnName & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(1)), "", objTabSec.Rows(0).Item(1)) & "-" & objTabSec.Columns(2).ColumnName & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(2)), "", objTabSec.Rows(0).Item(2))
+                        strMrkval = objTabSec.Columns(4).ColumnName & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(4)), "", objTabSec.Rows(0).Item(4)) & "-" & objTabSec.Columns(5).ColumnName & " = " & IIf(IsDBNull(objTabSec.Rows(0).Item(5)), "", objTabSec.Rows(0).Item(5))
                     Else
                         sqlstr = "Select CertificateNo,Type,InterestRate,Amount,MaturityAmount from GovtCertSecurity Where ACno = " & drwRow("AcNo")
                         objTabSec = OpenDataTable(sqlstr, objTabSec, "", True)
@@ -108,7 +108,7 @@ Partial Public Class clsVELTAZOReport
                                 ' Example: 5000 and its date give "Dep. Amt= 5000- Date=
                                 ' <date>".
                                 strval = "Dep. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(3)), "", objTabSec.Rows(0).Item(3)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(4)), "", objTabSec.Rows(0).Item(4))
-                                strMrkval = "Mat. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(5)), "", objTabSec.Rows(0).Item(5)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(6)), "", objTabSec.Rows(0).Item(6))
+                                strMrkval = "Mat. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(6)), "", objTabSec.Rows(0).Item(6)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(5)), "", objTabSec.Rows(0).Item(5))
                             Else
                                 ' The inner join to scriptmaster means a bond whose
                                 ' CompanyCode has no scriptmaster row is not found. The
@@ -120,8 +120,8 @@ Partial Public Class clsVELTAZOReport
                                 If objTabSec.Rows.Count > 0 Then
                                     strPro = objTabSec.Columns(0).ColumnName & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(0)), "", objTabSec.Rows(0).Item(0))
                                     strval = "Cert. No= " & IIf(IsDBNull(objTabSec.Rows(0).Item(1)), "", objTabSec.Rows(0).Item(1)) & "- " & objTabSec.Columns(2).ColumnName & "= " & IIf(IsDBNull(objTabSec.Rows(0).Item(2)), "", objTabSec.Rows(0).Item(2))
-                                    strMrkval = "Dep. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(3)), "", objTabSec.Rows(0).Item(3)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(4)), "", objTabSec.Rows(0).Item(4))
-                                    str4 = "Mat. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(5)), "", objTabSec.Rows(0).Item(5)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(6)), "", objTabSec.Rows(0).Item(6))
+                                    strMrkval = "Dep. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(4)), "", objTabSec.Rows(0).Item(4)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(3)), "", objTabSec.Rows(0).Item(3))
+                                    str4 = "Mat. Amt= " & IIf(IsDBNull(objTabSec.Rows(0).Item(6)), "", objTabSec.Rows(0).Item(6)) & "- Date= " & IIf(IsDBNull(objTabSec.Rows(0).Item(5)), "", objTabSec.Rows(0).Item(5))
                                 Else
                                     ' The same scriptmaster inner join applies here. Unmatched
                                     ' share rows let the account fall through to vehicles.
@@ -225,10 +225,14 @@ Partial Public Class clsVELTAZOReport
                     End If
                 End If
             End If
-            drwRow("sec1") = strPro
-            drwRow("sec2") = strval
-            drwRow("sec3") = strMrkval
-            drwRow("sec4") = str4
+            Dim m As String = If(DBType = DataBaseTypeEnum.ORACLE, ":", "@")
+            Dim cmdSec As Common.DbCommand = GetDataCommand("Update " & tblName & " Set Sec1 = " & m & "Sec1, Sec2 = " & m & "Sec2, Sec3 = " & m & "Sec3, Sec4 = " & m & "Sec4 Where AcNo = " & m & "AcNo")
+            cmdSec.Parameters.Add(GetDBParameter(cmdSec, m & "Sec1", Data.DbType.String, strPro))
+            cmdSec.Parameters.Add(GetDBParameter(cmdSec, m & "Sec2", Data.DbType.String, strval))
+            cmdSec.Parameters.Add(GetDBParameter(cmdSec, m & "Sec3", Data.DbType.String, strMrkval))
+            cmdSec.Parameters.Add(GetDBParameter(cmdSec, m & "Sec4", Data.DbType.String, str4))
+            cmdSec.Parameters.Add(GetDBParameter(cmdSec, m & "AcNo", Data.DbType.Int32, drwRow("AcNo")))
+            ExecuteCommand(cmdSec, True)
         Next
         ' The table name is a fixed non-empty string, so the length check always passes and
         ' the work table is dropped before returning.
