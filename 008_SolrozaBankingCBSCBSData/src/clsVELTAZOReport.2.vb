@@ -1314,11 +1314,20 @@ Partial Public Class clsVELTAZOReport
 
                 End If
         End Select
-        ' Runs, in one call, all the INSERTs collected by the matched branch. It is skipped
+        ' Runs all the INSERTs collected by the matched branch: in one call on SQL Server,
+        ' and one statement per call on Oracle. It is skipped
         ' when nothing was collected, which happens for an unknown name and for
         ' VELTAZO25_ReportDet.
         If msTSql <> "" Then
-            ExecuteQuery(msTSql, True, 180)
+            If DBType = DataBaseTypeEnum.Oracle Then
+                For Each strStmt As String In Split(msTSql, "INSERT INTO ")
+                    If strStmt.Trim <> "" Then
+                        ExecuteQuery("INSERT INTO " & strStmt, True, 180)
+                    End If
+                Next
+            Else
+                ExecuteQuery(msTSql, True, 180)
+            End If
         End If
 
     End Sub
