@@ -190,8 +190,8 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
         Dim mTmpSQL As String
 
         If mFromDate.Month >= 4 And mFromDate.Month <= 12 Then
-            mPFYear = mFromDate.Year + 1
-            mFYear = mFromDate.Year
+            mPFYear = mFromDate.Year
+            mFYear = mFromDate.Year + 1
         Else
             mPFYear = mFromDate.Year - 1
             mFYear = mFromDate.Year
@@ -199,7 +199,7 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
         Try
             DeleteDummyTable(mTempFld)
             If DBType = DataBaseTypeEnum.ORACLE Then
-                mTmpSQL = "Create Table " & mTempFld & "  AS  ( Select (r2.rec) as Cnt,M.AcNo,M.Acno As Acn, LM.LimitNumber,M.AcType,A.BaseType, A.AlphaCode,  A.AccountName,A1.DESCR, " & "Ltrim(Rtrim(C.ResAddress1 || ' ' || C.ResAddress2 || ' ' || C.ResAddress3 || ' ' || C.ResCity)) As Address , Ac.Purpose,P.Descr As PurposeName,S.Descr As SecurityType, M.Name, " & "(SELECT AVG(NVL(C.ANNUALINCOME,0)) FROM CUSTOMER C  WHERE M.CUSTomerNumber=C.CODE GROUP BY C.CODE) as AVG,  LM.EffectiveDate as SanctionDate , " _
+                mTmpSQL = "Create Table " & mTempFld & "  AS  Select (r2.rec) as Cnt,M.AcNo,M.Acno As Acn, LM.LimitNumber,M.AcType,A.BaseType, A.AlphaCode,  A.AccountName,A1.DESCR, " & "Ltrim(Rtrim(C.ResAddress1 || ' ' || C.ResAddress2 || ' ' || C.ResAddress3 || ' ' || C.ResCity)) As Address , Ac.Purpose,P.Descr As PurposeName,S.Descr As SecurityType, M.Name, " & "(SELECT AVG(NVL(C.ANNUALINCOME,0)) FROM CUSTOMER C  WHERE M.CUSTomerNumber=C.CODE GROUP BY C.CODE) as AVG,  LM.EffectiveDate as SanctionDate , " _
                 & " case when to_Number(to_Char(NVL(LM.EffectiveDate,to_Date('01-Jan-1900')),'MM')) <= 3   then to_Number(to_Char(NVL(LM.EffectiveDate,to_Date('01-Jan-1900')),'YYYY')) " & "else to_Number(to_Char(NVL(LM.EffectiveDate,to_Date('01-Jan-1900')),'YYYY')) +1 end  as year," & "lm.Amount as principle,  " & "Lm.Amount as DisbursedAmount,Lm.Amount as Limit , " _
                  & " lm.renewaldate as RepaymentSchedule , " _
                  & "(select sum(l.amount) from " _
@@ -215,16 +215,16 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
                  & " And M.AcNo between " & mFromAcNo & " and " & mToAcNo & " And A.BaseType In (4,5)  " _
                  & " And lm.effectivedate >= '" & GetDateStringForSQL(mToDate, False) & "' and lm.effectivedate <= '31-Mar-" & mFYear _
                  & "') r1 , (select count(*) as rec From AUTHORITY A1 ,Accounts M,Customer C,AccountType A," _
-                 & "Purpose P,LimitAccount Lm,SecurityNature S  , AccountCodes ac  Where m.acno = ac.acno and M.AcType = A.Code AND A1.CODE=Ac.AUTHORITY and a1.code= 0 And M.Customernumber = C.Code  And m.Acno = Lm.Acno And " _
+                 & "Purpose P,LimitAccount Lm,SecurityNature S  , AccountCodes ac  Where m.acno = ac.acno and M.AcType = A.Code AND A1.CODE=Ac.AUTHORITY and a1.code= " & mSanctionBy & " And M.Customernumber = C.Code  And m.Acno = Lm.Acno And " _
                  & " m.Acno = Lm.Acno And Ac.Purpose = P.Code And Lm.SecurityCode = S.Code And NVL(Lm.Status,0) <> 9 And NVL(M.Status,0) <> 9" _
                  & " And M.AcNo Between " & mFromAcNo & " and " & mToAcNo & " And A.BaseType In (4,5)  and lm.effectivedate >= '01-Apr-" & mPFYear _
                  & "' And lm.effectivedate <= '" & GetDateStringForSQL(mFromDate, False) & "') r2" _
                  & " Where m.Acno = ac.acno and M.AcType = A.Code " _
-                 & " And M.CustomerNumber = C.Code AND A1.CODE=Ac.AUTHORITY and a1.code= 0 And m.Acno = Lm.Acno And  Ac.Purpose = P.Code(+) " _
+                 & " And M.CustomerNumber = C.Code AND A1.CODE=Ac.AUTHORITY and a1.code= " & mSanctionBy & " And m.Acno = Lm.Acno And  Ac.Purpose = P.Code(+) " _
                  & " And m.Acno = LM.Acno  And LM.SecurityCode = S.Code (+)  And NVL(M.Status,0) <> 9 " _
                  & " And NVL(LM.Status,0) <> 9 And M.Acno Between " & mFromAcNo _
                  & " And " & mToAcNo & " And A.BaseType In (4,5)" _
-                 & " and lm.effectivedate >= '" & GetDateStringForSQL(mFromDate, False) & "' and lm.effectivedate <= '" & GetDateStringForSQL(mToDate, False) & "' ) TMP order by acno"
+                 & " and lm.effectivedate >= '" & GetDateStringForSQL(mFromDate, False) & "' and lm.effectivedate <= '" & GetDateStringForSQL(mToDate, False) & "' order by m.acno"
 
                 mGenRegSQL = mTmpSQL
 
@@ -255,13 +255,13 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
                 & mToAcNo & " And A.BaseType In (4,5)   And lm.effectivedate >= '" & mToDate.ToString(SQLDATEFORMAT(False)) & "' and lm.effectivedate <= '31-Mar-" & mFYear _
                 & "') r1 , (select count(*) as rec From AUTHORITY A1 ,Accounts M,Customer C,AccountType A," _
                 & "Purpose P,LimitAccount Lm,SecurityNature S  , AccountCodes ac  " _
-                & "Where m.acno = ac.acno and M.AcType = A.Code AND A1.CODE=Ac.AUTHORITY and a1.code= 0 And M.Customernumber = C.Code  And m.Acno = Lm.Acno And " _
+                & "Where m.acno = ac.acno and M.AcType = A.Code AND A1.CODE=Ac.AUTHORITY and a1.code= " & mSanctionBy & " And M.Customernumber = C.Code  And m.Acno = Lm.Acno And " _
                 & " m.Acno = Lm.Acno And Ac.Purpose = P.Code" _
                 & " And Lm.SecurityCode = S.Code And IsNull(Lm.Status,0) <> 9 And IsNull(M.Status,0) <> 9" _
                 & " And M.AcNo Between " & mFromAcNo & " and " & mToAcNo & " And A.BaseType In (4,5)  and lm.effectivedate >= '01-Apr-" & mPFYear _
                 & "' And lm.effectivedate <= '" & mFromDate.ToString(SQLDATEFORMAT(False)) & "') r2" _
                 & " Where m.Acno = ac.acno and M.AcType = A.Code " _
-                & " And M.CustomerNumber = C.Code AND A1.CODE=Ac.AUTHORITY and a1.code= 0 And m.Acno = Lm.Acno " _
+                & " And M.CustomerNumber = C.Code AND A1.CODE=Ac.AUTHORITY and a1.code= " & mSanctionBy & " And m.Acno = Lm.Acno " _
                 & "And  Ac.Purpose *= P.Code  And m.Acno = LM.Acno  And LM.SecurityCode *= S.Code " _
                 & " And IsNull(M.Status,0) <> 9  And IsNull(LM.Status,0) <> 9 And M.Acno Between " & mFromAcNo _
                 & " And " & mToAcNo & " And A.BaseType In (4,5) and lm.effectivedate >= '" & mFromDate.ToString(SQLDATEFORMAT(False)) _
@@ -281,6 +281,7 @@ ByVal mToDate As Date, ByVal mFromAcNo As Double, ByVal mToAcNo As Double, ByVal
                         CType(Cls.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
                         Cls.m_Report.Database.Tables(0).SetDataSource(DtTemp)
                     Catch ex As Exception
+                        Throw
                     End Try
                     blnData = True
                     GetControlFormRegister = Cls.m_Report
