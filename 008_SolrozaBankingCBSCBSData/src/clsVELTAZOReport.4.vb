@@ -165,27 +165,27 @@ Partial Public Class clsVELTAZOReport
                 ' duplicates.
                 strSQL = "Select M.AcNo,M.Acno As Acn,LM.LimitNumber,M.AcType,A.BaseType,A.AlphaCode,A.AccountName, " & _
                          " Acs.Purpose,P.Descr As PurposeName, " & _
-                         " M.Name,SanctionDate = LM.EffectiveDate,LM.RenewalDate, " & _
+                         " M.Name,LM.EffectiveDate As SanctionDate,LM.RenewalDate, " & _
                          " I.InsuranceAmount, I.InsuranceDate, I.RenewalDate" & _
                          " From Accounts M,Customer C,AccountType A, " & _
                          " Purpose P,LoanDetails L ,LimitAccount Lm , InsuranceMaster I  , AccountCodes Acs" & _
                          " Where M.AcType =  A.Code " & _
                          " And M.CustomerNumber = C.Code " & _
-                         " And m.Acno = L.Acno And Acs.Purpose = P.Code(+) And m.Acno  = LM.Acno And m.Acno = I.Acno" & _
+                         " And m.Acno = L.Acno And Acs.Acno = m.Acno And Acs.Purpose = P.Code(+) And m.Acno  = LM.Acno And m.Acno = I.Acno" & _
                          " And Lm.LimitNumber = I.LimitNo" & _
                          " And M.Status <> 9 And LM.Status <> 9 " & _
                          " And I.InsuranceDate Between " & "'" & GetDateStringForSQL(mFromDate, False) & "'" & " And " & "'" & GetDateStringForSQL(mToDate, False) & "'" & _
                          " And M.Acno Between " & mFromAcno & " And " & mToAcno & _
                          " And  A.BaseType In (5)" & _
                          " Union ALL Select M.AcNo,M.Acno As Acn,L.LimitNumber,M.AcType,A.BaseType, " & _
-                         " A.AlphaCode,A.AccountName, Acs.Purpose,P.Descr As PurposeName, M.Name, SanctionDate = L.EffectiveDate, " & _
+                         " A.AlphaCode,A.AccountName, Acs.Purpose,P.Descr As PurposeName, M.Name, L.EffectiveDate As SanctionDate, " & _
                          " L.RenewalDate, I.InsuranceAmount, I.InsuranceDate, I.RenewalDate" & _
                          " From Accounts M,Customer C, " & _
                          " AccountType A,LimitAccount L,Purpose P ,InsuranceMaster I ,AccountCodes Acs" & _
                          " Where M.AcType = A.Code " & _
                          " And M.CustomerNumber = C.Code" & _
                          " And m.Acno = L.Acno And m.Acno = L.Acno And m.Acno = I.Acno And " & _
-                         " L.LimitNumber = I.LimitNo And Acs.Purpose = P.Code(+) And L.Status <> 9 And M.Status <> 9" & _
+                         " L.LimitNumber = I.LimitNo And Acs.Acno = m.Acno And Acs.Purpose = P.Code(+) And L.Status <> 9 And M.Status <> 9" & _
                          " And " & _
                          " I.InsuranceDate Between " & "'" & GetDateStringForSQL(mFromDate, False) & "'" & " And " & "'" & GetDateStringForSQL(mToDate, False) & "'" & _
                          " And M.Acno Between " & mFromAcno & " And " & mToAcno & _
@@ -199,7 +199,7 @@ Partial Public Class clsVELTAZOReport
                          " Purpose P,LoanDetails L ,LimitAccount Lm , InsuranceMaster I  , AccountCodes Acs" & _
                          " Where M.AcType =  A.Code " & _
                          " And M.CustomerNumber = C.Code " & _
-                         " And m.Acno = L.Acno And Acs.Purpose *= P.Code And m.Acno  = LM.Acno And m.Acno = I.Acno" & _
+                         " And m.Acno = L.Acno And Acs.Acno = m.Acno And Acs.Purpose *= P.Code And m.Acno  = LM.Acno And m.Acno = I.Acno" & _
                          " And Lm.LimitNumber = I.LimitNo" & _
                          " And M.Status <> 9 And LM.Status <> 9 " & _
                          " And I.InsuranceDate Between " & "'" & mFromDate.ToString(SQLDATEFORMAT(False)) & "'" & " And " & "'" & mToDate.ToString(SQLDATEFORMAT(False)) & "'" & _
@@ -213,7 +213,7 @@ Partial Public Class clsVELTAZOReport
                          " Where M.AcType = A.Code " & _
                          " And M.CustomerNumber = C.Code" & _
                          " And m.Acno = L.Acno And m.Acno = L.Acno And m.Acno = I.Acno And " & _
-                         " L.LimitNumber = I.LimitNo And Acs.Purpose *= P.Code And L.Status <> 9 And M.Status <> 9" & _
+                         " L.LimitNumber = I.LimitNo And Acs.Acno = m.Acno And Acs.Purpose *= P.Code And L.Status <> 9 And M.Status <> 9" & _
                          " And " & _
                          " I.InsuranceDate Between " & "'" & mFromDate.ToString(SQLDATEFORMAT(False)) & "'" & " And " & "'" & mToDate.ToString(SQLDATEFORMAT(False)) & "'" & _
                          " And M.Acno Between " & mFromAcno & " And " & mToAcno & _
@@ -252,8 +252,7 @@ Partial Public Class clsVELTAZOReport
             Dim strSQL As String
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' This is the same insurance query shape as GetDCBNPAReport, except that
-                ' AccountCodes is tied to the account by Acs.Acno = m.Acno and Purpose comes from
-                ' P.Code. Results go to a different template.
+                ' Purpose comes from P.Code. Results go to a different template.
                 strSQL = "Select M.AcNo,M.Acno As Acn,LM.LimitNumber,M.AcType,A.BaseType,A.AlphaCode,A.AccountName, " & _
                          " p.Code as Purpose,P.Descr As PurposeName, M.Name, SanctionDate, LM.RenewalDate, I.InsuranceAmount, " & _
                          " I.InsuranceDate, I.RenewalDate From Accounts M,Customer C,AccountType A,Purpose P,LoanDetails L , LimitAccount Lm , InsuranceMaster I  , AccountCodes acs" & _
@@ -339,8 +338,8 @@ Partial Public Class clsVELTAZOReport
                          " null as Ongoing, null as Complete, o.* from DisbursementSchedule m, (Select M.AcNo,M.Acno As Acn, " & _
                          " LM.LimitNumber, M.AcType,A.BaseType,A.AlphaCode,A.AccountName, Location, Occupation, Category, " & _
                          " SCC, SCCClassification, prioritysector, ResCity,  Ac.Purpose, P.Descr As PurposeName, SubPurpose, " & _
-                         " S.Descr As SubPurposeName,  M.Name,SanctionDate = LM.EffectiveDate, L.Principle, L.principle  as DisbAmount, " & _
-                         " DisbDate=NVL(L.LastDisbDate,LM.SanctionDate) From Accounts M,AccountType A, " & _
+                         " S.Descr As SubPurposeName,  M.Name,LM.EffectiveDate As SanctionDate, L.Principle, L.principle  as DisbAmount, " & _
+                         " NVL(L.LastDisbDate,LM.SanctionDate) As DisbDate From Accounts M,AccountType A, " & _
                          " Customer C,LoanDetails L,LimitAccount LM,Purpose P, SubPurpose S , AccountCodes ac Where " & _
                          " M.AcType = A.Code " & _
                          " And M.CustomerNumber = C.Code " & _
