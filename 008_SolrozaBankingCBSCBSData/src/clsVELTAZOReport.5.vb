@@ -236,23 +236,23 @@ Partial Public Class clsVELTAZOReport
                 ' Correlated on M.Acno: the sum of limits that are not status 9, are authorised =
                 ' 0, and whose renewal, document and stock renewal dates are empty or not yet
                 ' passed. With no matching limit the value is 0, not NULL.
-                strLimitAmt = "(select NVL(sum(Amount),0) from limitaccount where (RenewalDate is null or RenewalDate>=" & GetDateStringForSQL(mWorkingDate, False) & ") " & _
-                                "and (docrenewalDate is null or docrenewalDate >=" & GetDateStringForSQL(mFromDate, False) & ") and (stockrenewalDate is null or stockrenewalDate >=" & GetDateStringForSQL(mFromDate, False) & ") " & _
+                strLimitAmt = "(select NVL(sum(Amount),0) from limitaccount where (RenewalDate is null or RenewalDate>='" & GetDateStringForSQL(mFromDate, False) & "') " & _
+                                "and (docrenewalDate is null or docrenewalDate >='" & GetDateStringForSQL(mFromDate, False) & "') and (stockrenewalDate is null or stockrenewalDate >='" & GetDateStringForSQL(mFromDate, False) & "') " & _
                                 "and status <> 9 and authorised=0 and acno = M.Acno ) "
             Else
-                strLimitAmt = "(select isnull(sum(Amount),0) from limitaccount where (RenewalDate is null or RenewalDate>=" & GetDateStringForSQL(mFromDate, False) & ") " & _
-                             "and (docrenewalDate is null or docrenewalDate >=" & GetDateStringForSQL(mFromDate, False) & ") and (stockrenewalDate is null or stockrenewalDate >=" & GetDateStringForSQL(mFromDate, False) & ") " & _
+                strLimitAmt = "(select isnull(sum(Amount),0) from limitaccount where (RenewalDate is null or RenewalDate>='" & GetDateStringForSQL(mFromDate, False) & "') " & _
+                             "and (docrenewalDate is null or docrenewalDate >='" & GetDateStringForSQL(mFromDate, False) & "') and (stockrenewalDate is null or stockrenewalDate >='" & GetDateStringForSQL(mFromDate, False) & "') " & _
                              "and status <> 9 and authorised=0 and acno = M.Acno ) "
             End If
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Drawing power uses the same filter but checks every date against the working
                 ' date. It falls back to 0 so the overdue sum below never turns NULL.
-                strDP = "(select NVL(sum(drawingpower),0)  from limitaccount where (RenewalDate is null or RenewalDate>=" & GetDateStringForSQL(mWorkingDate, False) & ") " & _
-                        "and (docrenewalDate is null or docrenewalDate >=" & GetDateStringForSQL(mWorkingDate, False) & ") and (stockrenewalDate is null or stockrenewalDate >=" & GetDateStringForSQL(mWorkingDate, False) & ") " & _
+                strDP = "(select NVL(sum(drawingpower),0)  from limitaccount where (RenewalDate is null or RenewalDate>='" & GetDateStringForSQL(mWorkingDate, False) & "') " & _
+                        "and (docrenewalDate is null or docrenewalDate >='" & GetDateStringForSQL(mWorkingDate, False) & "') and (stockrenewalDate is null or stockrenewalDate >='" & GetDateStringForSQL(mWorkingDate, False) & "') " & _
                         "and status<>9 and authorised=0 and acno = M.Acno )"
             Else
-                strDP = "(select isnull(sum(drawingpower),0)  from limitaccount where (RenewalDate is null or RenewalDate>=" & GetDateStringForSQL(mWorkingDate, False) & ") " & _
-                        "and (docrenewalDate is null or docrenewalDate >=" & GetDateStringForSQL(mWorkingDate, False) & ") and (stockrenewalDate is null or stockrenewalDate >=" & GetDateStringForSQL(mWorkingDate, False) & ") " & _
+                strDP = "(select isnull(sum(drawingpower),0)  from limitaccount where (RenewalDate is null or RenewalDate>='" & GetDateStringForSQL(mWorkingDate, False) & "') " & _
+                        "and (docrenewalDate is null or docrenewalDate >='" & GetDateStringForSQL(mWorkingDate, False) & "') and (stockrenewalDate is null or stockrenewalDate >='" & GetDateStringForSQL(mWorkingDate, False) & "') " & _
                         "and status<>9 and authorised=0 and acno = M.Acno )"
             End If
 
@@ -438,9 +438,9 @@ Partial Public Class clsVELTAZOReport
                     " And M.auto = I.DailyAuto And I.Status =2 And M.AcNo = I.acno" & _
                     " And I.Acno  In( " & mAcno & ") And I.StatusDate Between '" & mFromDate.ToString(SQLDATEFORMAT(False)) & "' And '" & mToDate.ToString(SQLDATEFORMAT(False)) & "' "
 
-                ' On SQL Server the rows are inserted, so a table with this name and columns in
-                ' this order must exist when the statement runs.
-                strQry = "INSERT INTO " & strTempTab & " Select * FROM (" & strQry & ") TMP "
+                ' On SQL Server the table is created from the union with SELECT INTO, so its
+                ' columns take the query's names and order.
+                strQry = "SELECT * INTO " & strTempTab & " FROM (" & strQry & ") TMP "
             End If
             ExecuteQuery(strQry, True, 180)
 
