@@ -55,7 +55,6 @@ Partial Public Class clsVELTAZOReport
         Dim mCrtmp, mDT1 As DataRow
         Dim mDT, mCrtbl As DataTable
         Dim mQuery As String
-        Dim j As Integer
         Dim mLimit As Object
         Dim clsLimit As dLimit
         Dim cls As dBalances
@@ -126,10 +125,7 @@ Partial Public Class clsVELTAZOReport
                     ' Collateral market value is only gathered when the CollSecurity flag is
                     ' exactly 1; any other value gives 0.
                     If Val(mDT1("CollSecurity")) = 1 Then
-                        mCrtmp("MktColleSecurity13") = 0
-                        For j = 0 To 9
-                            If j <> mDT1("LoanType") Then mCrtmp("MktColleSecurity13") = mCrtmp("MktColleSecurity13") + GetPrimarySecurity(mDT1("Acno"), IIf(IsDBNull(mDT1("LoanType")) = True, 0, mDT1("LoanType")), False)
-                        Next
+                        mCrtmp("MktColleSecurity13") = GetPrimarySecurity(mDT1("Acno"), IIf(IsDBNull(mDT1("LoanType")) = True, 0, mDT1("LoanType")), False)
                     Else
                         mCrtmp("MktColleSecurity13") = 0
                     End If
@@ -162,7 +158,7 @@ Partial Public Class clsVELTAZOReport
                         mCallReport.m_Report.Database.Tables(0).SetDataSource(mCrtbl)
                         CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                         CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                        CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Document Register As On " & mWorkingDate.ToString("dd/MM/yyyy")
+                        CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Annual Return of Protested Bills As On " & mWorkingDate.ToString("dd/MM/yyyy")
                         blnData = True
                         Return mCallReport.m_Report
                     End If
@@ -171,14 +167,14 @@ Partial Public Class clsVELTAZOReport
                         mCallReport.m_Report.Database.Tables(0).SetDataSource(mCrtbl)
                         CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                         CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                        CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Document Register As On " & mWorkingDate.ToString("dd/MM/yyyy")
+                        CType(mCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Annual Return of Protested Bills As On " & mWorkingDate.ToString("dd/MM/yyyy")
                         blnData = True
                         Return mCallReport.m_Report
                     End If
                 End If
             End If
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "GetDCBAnnualReturnProtestedBill", g_modName, True)
         Finally
             ' Both helpers are released on every exit path, including early returns.
             cls = Nothing
@@ -217,7 +213,11 @@ Partial Public Class clsVELTAZOReport
             mQuery = "select acno, " & GetIsNullForSQL() & "(sum(amount),0) as Amount from monthlytransactions where trndate <= '" & GetDateStringForSQL(mTrnDate, False) & "' and  " & _
                     "acno = " & mAcno & " and Type in (15,16,17,20) and status =0 and authorised = 1 group by acno"
             mDt = OpenDataTable(mQuery, mDt, "", True)
-            Return mDt.Rows(0)("Amount")
+            If mDt.Rows.Count > 0 Then
+                Return mDt.Rows(0)("Amount")
+            Else
+                Return 0
+            End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetOtherCharges", g_modName, True)
         End Try
