@@ -204,10 +204,10 @@ Partial Public Class clsVELTAZOReport
                     repClass.m_Report.Database.Tables.Item(0).SetDataSource(dtRetData)
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    ' The heading always shows April of the previous year to March of mForDate's
-                    ' year, whatever window filtered the rows. For 10 Jun 2020 it prints
-                    ' 01/04/2019 To 31/03/2020.
-                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.Year - 1, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.Year, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
+                    ' The heading always shows the April to March fiscal year that contains
+                    ' mForDate, whatever window filtered the rows. For 10 Jun 2020 it prints
+                    ' 01/04/2020 To 31/03/2021.
+                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.AddMonths(-3).Year, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.AddMonths(-3).Year + 1, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
                     GetAnnualReturnDoubtfulAsset = repClass.m_Report
                     blnData = True
                     Exit Function
@@ -219,7 +219,7 @@ Partial Public Class clsVELTAZOReport
                     repClass.m_Report.Database.Tables.Item(0).SetDataSource(dtRetData)
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.Year - 1, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.Year, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
+                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.AddMonths(-3).Year, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.AddMonths(-3).Year + 1, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
                     GetAnnualReturnDoubtfulAsset = repClass.m_Report
                     blnData = True
                     Exit Function
@@ -231,7 +231,7 @@ Partial Public Class clsVELTAZOReport
                     repClass.m_Report.Database.Tables.Item(0).SetDataSource(dtRetData)
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.Year - 1, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.Year, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
+                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.AddMonths(-3).Year, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.AddMonths(-3).Year + 1, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
                     GetAnnualReturnDoubtfulAsset = repClass.m_Report
                     blnData = True
                     Exit Function
@@ -243,7 +243,7 @@ Partial Public Class clsVELTAZOReport
                     repClass.m_Report.Database.Tables.Item(0).SetDataSource(dtRetData)
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.Year - 1, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.Year, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
+                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.AddMonths(-3).Year, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.AddMonths(-3).Year + 1, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
                     GetAnnualReturnDoubtfulAsset = repClass.m_Report
                     blnData = True
                     Exit Function
@@ -255,7 +255,7 @@ Partial Public Class clsVELTAZOReport
                     repClass.m_Report.Database.Tables.Item(0).SetDataSource(dtRetData)
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repClass.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
-                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.Year - 1, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.Year, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
+                    CType(repClass.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Yearly Return On INCA From : " & DateSerial(mForDate.AddMonths(-3).Year, 4, 1).ToString("dd/MM/yyyy") & " To " & DateSerial(mForDate.AddMonths(-3).Year + 1, 3, 31).ToString("dd/MM/yyyy") & "  And From A/c Type : " & mFromAcno & " And " & mToAcno
                     GetAnnualReturnDoubtfulAsset = repClass.m_Report
                     blnData = True
                     Exit Function
