@@ -128,6 +128,9 @@ Partial Public Class clsVELTAZOReport
     Public Function GetLoanAdvanceReport(ByRef blnData As Boolean, ByVal mFromType As Integer, ByVal mToType As Integer, ByVal mForDate As DateTime, ByVal mUserId As String, ByVal mTerminalId As Integer, ByVal mBranchId As Integer, ByVal mWorkingDate As DateTime, ByVal mLoanAdvance As Boolean) As ReportDocument
         Dim mCurrMonthDate As Date, mPrevMonthDate As Date, mPrevYearDate As Date
         Dim strSQL As String
+        mCurrMonthDate = mForDate.Date
+        mPrevMonthDate = DateSerial(mForDate.Year, mForDate.Month, 0)
+        mPrevYearDate = mForDate.Date.AddYears(-1)
         Try
             Dim mRepObj As New clsCallReport
             Dim dt As New DataTable
@@ -179,7 +182,7 @@ Partial Public Class clsVELTAZOReport
                                 & GetDateStringForSQL(mPrevMonthDate, False) _
                                 & "'  and acno = at.glaccountnumber order by trndate desc)Where RowNum <=1) as prevmonthbal ,   (Select * From (Select closingbalance from balances where Trndate <='" _
                                 & GetDateStringForSQL(mCurrMonthDate, False) _
-                                & "'  and acno = at.glaccountnumber Order By TrnDate Desc)Where RowNum <=1) as currmonthbal  from  ( Select b.glaccountnumber, a.code  from accounttype a  left outer join (Select distinct glaccountnumber , (Select  code from accounttype where glaccountnumber is not null  and glaccountnumber = at.glaccountnumber) as code from accounttype Where RowNum<=1 at ) b  on b.code = a.code where a.glaccountnumber is not null  and basetype in(2,3,6) ) at,accounttype at1 where basetype in (2,3,6) and at1.code = at.code) b  group by basetype "
+                                & "'  and acno = at.glaccountnumber Order By TrnDate Desc)Where RowNum <=1) as currmonthbal  from  ( Select b.glaccountnumber, a.code  from accounttype a  left outer join (Select distinct glaccountnumber , (Select  code from accounttype where glaccountnumber is not null  and glaccountnumber = at.glaccountnumber and RowNum<=1) as code from accounttype at ) b  on b.code = a.code where a.glaccountnumber is not null  and basetype in(2,3,6) ) at,accounttype at1 where basetype in (2,3,6) and at1.code = at.code) b  group by basetype "
                 End If
             ElseIf mLoanAdvance = True Then
                 ' This is the SQL Server form of the loan query. It uses TOP 1 where Oracle uses
