@@ -108,7 +108,7 @@ Partial Public Class clsVELTAZOReport
                     bStr = "select ltrim(rtrim (t.alphacode)) actype ," & _
                             "a.acno as ACNo2 , " & _
                             "a.acno,a.name," & _
-                            " purpose," & _
+                            " ac.purpose as PurposeCode," & _
                             " b.descr as purpose" & _
                             " ,a.OpeningDate," & _
                             " (Select * From (SELECT l.Amount FROM LimitAccount as l" & _
@@ -133,7 +133,7 @@ Partial Public Class clsVELTAZOReport
                     bStr = "select ltrim(rtrim (t.alphacode)) actype ," & _
                             "a.acno as ACNo2 , " & _
                             "a.acno,a.name," & _
-                            " purpose," & _
+                            " ac.purpose as PurposeCode," & _
                             " b.descr as purpose" & _
                             " ,a.OpeningDate," & _
                             " (SELECT  Top 1 l.Amount FROM LimitAccount as l" & _
@@ -166,7 +166,7 @@ Partial Public Class clsVELTAZOReport
                 ' further down exits.
                 If dtold.Rows.Count > 0 Then
                     dt = New DataTable
-                    dt.Columns.Add("Actype", GetType(Integer))
+                    dt.Columns.Add("Actype", GetType(String))
                     dt.Columns.Add("acno2", GetType(String))
                     dt.Columns.Add("Acno", GetType(Long))
                     dt.Columns.Add("Name", GetType(String))
@@ -341,7 +341,7 @@ Partial Public Class clsVELTAZOReport
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ' Only authorised accounts with NPA code 1 to 6 are taken. Closed accounts
-                    ' (status 9) are kept only if ClosingDate is on or before mForDate.
+                    ' (status 9) are kept only if ClosingDate is after mForDate.
                     ExecuteQuery("Create Table into " & DumTable & " Select NPACODE as NPACODE, A.Acno, Actype," & _
                         " 0 as OutStanding1, 0 as Limit1 , 0 as DICGC1, 0 as Unsecured1," & _
                         " 0 as OutStanding2, 0 as Limit2 , 0 as DICGC2, 0 as Unsecured2," & _
@@ -352,7 +352,7 @@ Partial Public Class clsVELTAZOReport
                         " from AccountMaster am, Accounts a" & _
                         " where a.acno = am.acno and a.acno between " & mFromAcno & " and " & mToAcno & _
                         " and  authorised = 0 and  npacode in (1,2,3,4,5,6)" & _
-                        " and (status <> 9 or (status = 9 and ClosingDate <='" & GetDateStringForSQL(CDate(mForDate)) & "' ))")
+                        " and (status <> 9 or (status = 9 and ClosingDate >'" & GetDateStringForSQL(CDate(mForDate)) & "' ))")
                 Else
                     ' SELECT ... INTO creates the work table. Every amount column starts at 0 and
                     ' is filled per account below.
@@ -366,7 +366,7 @@ Partial Public Class clsVELTAZOReport
                         " from AccountMaster am, Accounts a" & _
                         " where a.acno = am.acno and a.acno between " & mFromAcno & " and " & mToAcno & _
                         " and  authorised = 0 and  npacode in (1,2,3,4,5,6)" & _
-                        " and (status <> 9 or (status = 9 and ClosingDate <='" & mForDate.ToString(SQLDATEFORMAT) & "' ))")
+                        " and (status <> 9 or (status = 9 and ClosingDate >'" & mForDate.ToString(SQLDATEFORMAT) & "' ))")
                 End If
                 dtacType = OpenDataTable("Select * from " & DumTable, dtacType, DumTable)
 
