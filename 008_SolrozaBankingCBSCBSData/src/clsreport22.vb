@@ -29,7 +29,7 @@ Partial Public Class ClsReport2
                 If StartDate = mWorkingDate And EndDate = mWorkingDate Then
                     strtrnTableName = "DailyTransactions"
                 Else
-                    If (Month(StartDate) = Month(EndDate)) And (Year(EndDate) = Year(mWorkingDate)) Then
+                    If (Month(StartDate) = Month(EndDate)) And (Year(StartDate) = Year(EndDate)) And (Year(EndDate) = Year(mWorkingDate)) Then
                         strtrnTableName = GetTrnMonthTableName(StartDate, True)
                     Else
                         strtrnTableName = "MonthlyTransactions"
@@ -44,7 +44,7 @@ Partial Public Class ClsReport2
                 strSql = " select a.Progid,  b.FunctionName, a.TrnDate " & _
                     " ,c.VoucherType,a.AcNo,a.CustNo " & _
                     " ,d.Name as AccountName,c.Amount, " & _
-                    " " & IIf(DBType = DataBaseTypeEnum.Oracle, "Cast(e.Code as varchar2(20)) || ' ' || e.Descr", "Cast(RM.Code as varchar) + ' ' + RM.Descr") & _
+                    " " & IIf(DBType = DataBaseTypeEnum.Oracle, "Cast(e.Code as varchar2(20)) || ' ' || e.Descr", "Cast(e.Code as varchar) + ' ' + e.Descr") & _
                     " as RejectionDesc,a.Remarks ,KeyField1,KeyField2,a.Reasoncode,a.ReasonAuto,e.Code as ReasonCode1 " & _
                     " from RejectReasonTrn a left Outer Join  " & _
                     " AuthorisationMaster b on(a.Progid = b.ProgId ) " & _
@@ -63,7 +63,7 @@ Partial Public Class ClsReport2
                     " d.Acno " & _
                     " End " & _
                     " ) left Outer Join RejectReasonMaster e " & _
-                    " on " & IIf(DBType = DataBaseTypeEnum.Oracle, " (instr(a.reasoncode,',' || cast(e.Code as varchar2(20)) || ',',1) > 0 OR cast(a.ReasonCode as varchar2(200))=cast(e.Code as varchar2(200))) ", " cast(R.ReasonCode as varchar)=cast(RM.Code as varchar) ") & _
+                    " on " & IIf(DBType = DataBaseTypeEnum.Oracle, " (instr(a.reasoncode,',' || cast(e.Code as varchar2(20)) || ',',1) > 0 OR cast(a.ReasonCode as varchar2(200))=cast(e.Code as varchar2(200))) ", " cast(a.ReasonCode as varchar)=cast(e.Code as varchar) ") & _
                     " where a.TrnDate >= '" & GetDateStringForSQL(StartDate, False) & "' and a.TrnDate <= '" & GetDateStringForSQL(EndDate, False) & "' and a.Progid >= " & FromOption & "  and a.Progid <= " & ToOption & "  "
                 ' When the range ends on the working date but reads a month or monthly table,
                 ' today's postings are still in DailyTransactions. This second branch joins that
@@ -75,7 +75,7 @@ Partial Public Class ClsReport2
                         " b.FunctionName, a.TrnDate " & _
                         " ,c.VoucherType,a.AcNo,a.CustNo " & _
                         " ,d.Name as AccountName,c.Amount, " & _
-                        " " & IIf(DBType = DataBaseTypeEnum.Oracle, "Cast(e.Code as varchar2(20)) || ' ' || e.Descr", "Cast(RM.Code as varchar) + ' ' + RM.Descr") & " as RejectionDesc,a.Remarks " & _
+                        " " & IIf(DBType = DataBaseTypeEnum.Oracle, "Cast(e.Code as varchar2(20)) || ' ' || e.Descr", "Cast(e.Code as varchar) + ' ' + e.Descr") & " as RejectionDesc,a.Remarks " & _
                         " ,KeyField1,KeyField2,a.Reasoncode,a.ReasonAuto,e.Code as ReasonCode1 " & _
                         " from RejectReasonTrn a left Outer Join  " & _
                         " AuthorisationMaster b on(a.Progid = b.ProgId ) " & _
@@ -94,7 +94,7 @@ Partial Public Class ClsReport2
                         " d.Acno " & _
                         " End " & _
                         " ) left Outer Join RejectReasonMaster e " & _
-                        " on " & IIf(DBType = DataBaseTypeEnum.Oracle, " (instr(a.reasoncode,',' || cast(e.Code as varchar2(20)) || ',',1) > 0 OR cast(a.ReasonCode as varchar2(200))=cast(e.Code as varchar2(200))) ", " cast(R.ReasonCode as varchar)=cast(RM.Code as varchar) ") & _
+                        " on " & IIf(DBType = DataBaseTypeEnum.Oracle, " (instr(a.reasoncode,',' || cast(e.Code as varchar2(20)) || ',',1) > 0 OR cast(a.ReasonCode as varchar2(200))=cast(e.Code as varchar2(200))) ", " cast(a.ReasonCode as varchar)=cast(e.Code as varchar) ") & _
                         " where a.TrnDate >= '" & GetDateStringForSQL(StartDate, False) & "' and a.TrnDate <= '" & GetDateStringForSQL(EndDate, False) & "' and a.Progid >= " & FromOption & "  and a.Progid <= " & ToOption & "  "
                     End If
                 End If
@@ -191,6 +191,8 @@ Partial Public Class ClsReport2
                 " and   e.custno = r.custno And " & GetIsNullForSQL() & "(r.status,0) = 0  and e.workingdate = '" & GetDateStringForSQL(mvarRetireDate, False) & "' " & _
                 " " & strcondition & " " & _
                 " order by a.Customernumber,a.Acno,e.WorkingDate "
+            Else
+                Return Nothing
             End If
 
             AddToLog("GetRetireEmployeeAcList", strSql)
