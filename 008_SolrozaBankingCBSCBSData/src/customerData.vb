@@ -26,8 +26,6 @@ Public Class dCreditRatePattern
                     ' run.
                     sQuery = dbHelper.GetSelectQuery(TableName) & " where code=" & intPatternCd & " and startingdate='" & GetDateStringForSQL(vStartDate, False) & "'"
                 End If
-            Else
-                sQuery = dbHelper.GetSelectQuery(TableName) & " where code=" & intPatternCd & " and startingdate='" & GetDateStringForSQL(vStartDate, False) & "'"
             End If
 
             Return OpenDataTable(sQuery, TableName, True)
@@ -191,7 +189,7 @@ Public Class dCreditRatePattern
                     End If
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
             sQuery = "select code,description,startingdate,endingdate from CreditRatePattern" & _sb.ToString & " order by code"
@@ -265,7 +263,7 @@ Public Class dCreditRatePattern
                     End If
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
 
