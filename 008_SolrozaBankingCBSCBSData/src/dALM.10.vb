@@ -407,19 +407,17 @@ Partial Public Class dALM
                             End If
 
 
-                            dtbTemp = OpenDataTable(strCreate, dtbTemp, TableName, True)
+                            dtbTemp = OpenDataTable(strCreate, TableName, True)
                             If dtbTemp.Rows.Count > 0 Then
                                 blnExecute = True
 
                                 If intOptInd = 1 Then
                                     dtrAlm("RowHead") = RowHead(intRow)
                                     dtrAlm("RepIndex") = intRow
-                                    If intCol = 0 Then
-                                        ' A DBNull result is stored as 0, because the grid columns
-                                        ' default to 0 and are summed on the report.
-                                        dtrAlm(intCol) = IIf(IsDBNull(dtbTemp.Rows(0)("depamt")), 0, dtbTemp.Rows(0)("depamt"))
-                                        dtrAlm(17 + intCol) = IIf(IsDBNull(dtbTemp.Rows(0)("totrec")), 0, dtbTemp.Rows(0)("totrec"))
-                                    End If
+                                    ' A DBNull result is stored as 0, because the grid columns
+                                    ' default to 0 and are summed on the report.
+                                    dtrAlm(intCol) = IIf(IsDBNull(dtbTemp.Rows(0)("depamt")), 0, dtbTemp.Rows(0)("depamt"))
+                                    dtrAlm(17 + intCol) = IIf(IsDBNull(dtbTemp.Rows(0)("totrec")), 0, dtbTemp.Rows(0)("totrec"))
                                 Else
 
                                     For Each dtrTemp In dtbTemp.Rows
