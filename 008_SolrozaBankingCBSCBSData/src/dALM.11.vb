@@ -27,6 +27,11 @@ Partial Public Class dALM
                         Case 0
                             RowCondition(rowCounter) = " InterestRate < " & ArrRow(rowCounter)
                             RowHead(rowCounter) = "Upto " & ArrRow(rowCounter)
+                            If Val(ArrRow(rowCounter + 1)) = 0 Then
+                                RowCondition(rowCounter + 1) = " InterestRate >= " & ArrRow(rowCounter)
+                                RowHead(rowCounter + 1) = "More than " & ArrRow(rowCounter)
+                                rowCounter = rowCounter + 1
+                            End If
                         Case 1 To 10
                             ' The lower bound is inclusive and the upper bound exclusive, so a
                             ' rate equal to a threshold falls into exactly one bucket.
@@ -82,6 +87,11 @@ Partial Public Class dALM
                         Case 0
                             ColCondition(colCounter) = amountstr & " <= " & ArrCol(colCounter)
                             ColHead(colCounter) = "Upto " & ArrCol(colCounter)
+                            If Val(ArrCol(colCounter + 1)) = 0 Then
+                                ColCondition(colCounter + 1) = amountstr & " >= " & Val(ArrCol(colCounter)) + 1
+                                ColHead(colCounter + 1) = "More than " & Val(ArrCol(colCounter)) + 1
+                                colCounter = colCounter + 1
+                            End If
                         Case 1 To 10
                             ' In VB, + binds tighter than &, so Val(...) + 1 is added before it is
                             ' joined into the text.
@@ -324,6 +334,7 @@ Partial Public Class dALM
                     Row("b3_4") = dbl3_4
                     Row("b4_5") = dbl4_5
                     Row("b5above") = dbl5Above
+                    Row("per") = dblPer
                     If UpdateDataTable(dt, True) = False Then
                         strError = " Record Not Updated "
                     End If
