@@ -122,7 +122,7 @@ Partial Public Class dALM
         Try
             Dim strSelectSQL As String
             strSelectSQL = dbHelper.GetSelectQuery("almreport")
-            dt = OpenDataTable(strSelectSQL, TableName, True)
+            dt = OpenDataTable(strSelectSQL, "almreport", True)
 
             dtr = dt.NewRow
             dtr("ALMNo") = ALMNo
@@ -140,6 +140,7 @@ Partial Public Class dALM
             dtr("b3_4") = cur3_4
             dtr("b4_5") = cur4_5
             dtr("b5above") = cur5ABOVE
+            dt.Rows.Add(dtr)
             GetALMReportInsert = UpdateDataTable(dt, True)
             If Not GetALMReportInsert Then
                 strError = " Record Not Inserted "
