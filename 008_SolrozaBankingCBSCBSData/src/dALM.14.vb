@@ -13,6 +13,7 @@ Partial Public Class dALM
         Dim Rs_ALM As DataTable
         Dim R As DataRow
         Dim X As DataRow
+        Dim Y As DataRow
         Dim Rs_AlmRep As New DataTable
 
         Dim varmatamount As String
@@ -41,8 +42,8 @@ Partial Public Class dALM
         Try
             getDepositRec = False
 
-            ' Only the first row, the lowest almno, is used later for ALMNo, Description and the
-            ' bucket percentages.
+            ' Each row gives one report row, with its own ALMNo, Description and bucket
+            ' percentages.
             varSQL = dbHelper.GetSelectQuery("almmastermaping") & " where entryflag =3 and basetype in(6) AND ALMREPNO =" & ALMRepNo & " order by almno "
 
             Rs_Rep = OpenDataTable(varSQL, Rs_Rep, TableName, True)
@@ -53,7 +54,9 @@ Partial Public Class dALM
                 Exit Function
             End If
 
-            For Each X In Rs_AlmRep.Rows
+            For Each X In Rs_Rep.Rows
+                varidA = 0 : varidB = 0 : varidD = 0 : varidE = 0 : varidF = 0 : varidG = 0
+                varidH = 0 : varidI = 0 : varidJ = 0 : varidK = 0 : varidL = 0
                 varDepositAmount = Val(X("DepositAmount"))
                 varINTERESTDUE = Val(X("INTERESTDUE"))
                 varINTERESTPAID = Val(X("INTERESTPAID"))
@@ -76,7 +79,7 @@ Partial Public Class dALM
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     varSQL = " select nvl(sum(" & varmatamount & "),0) as depamt" _
                     & " ,a.maturitydate as depdate," _
-                    & " (to_date('" & CDate(varRepDate).ToString(SQLDATEFORMAT(False)) & "')-a.maturitydate)" _
+                    & " (a.maturitydate-to_date('" & CDate(varRepDate).ToString(SQLDATEFORMAT(False)) & "'))" _
                     & " as leftPeriodDay " _
                     & " from depositmaster a, accounttype b, balances c, accounts d " _
                     & " Where b.glaccountnumber = c.acno and a.acno = d.acno" _
@@ -89,7 +92,7 @@ Partial Public Class dALM
                     & " group by a.maturitydate " _
                     & " Union All " _
                     & " select nvl(sum(a.maturityamount),0) as depamt ,a.overduedate as depdate," _
-                    & "(to_date('" & CDate(varRepDate).ToString(SQLDATEFORMAT(False)) & "')-a.overduedate) as leftPeriodDay " _
+                    & "(a.overduedate-to_date('" & CDate(varRepDate).ToString(SQLDATEFORMAT(False)) & "')) as leftPeriodDay " _
                     & " from depositmaster a, accounttype b, balances c, accounts d " _
                     & " Where b.glaccountnumber = c.acno and a.acno = d.acno " _
                     & " and b.currencycode = d.currencycode " _
@@ -155,70 +158,73 @@ Partial Public Class dALM
                 varSQL = varSQL & " order by depdate "
                 varSQL = ReplaceIsNull(varSQL)
 
+                Rs_AlmRep = New DataTable
                 Rs_AlmRep = OpenDataTable(varSQL, Rs_AlmRep, TableName, True)
 
                 If Rs_AlmRep.Rows.Count > 0 Then
+                  For Each Y In Rs_AlmRep.Rows
                     ' Rows dated on or before the report date always go to the first bucket,
                     ' whatever their leftperiodday.
-                    If CDate(X("depdate")) > CDate(varRepDate) Then
+                    If CDate(Y("depdate")) > CDate(varRepDate) Then
                         ' Cases are tried in order and the first match wins, so each bound is
                         ' exclusive: under 16 is 0 to 15 days, under 365 is 181 to 364, under 730
                         ' is one to two years. A value of 45 lands in varidG (b31_60), and 365
                         ' lands in varidB (b1_2). Each amount is taken as an absolute value in
                         ' units of 100000, so 2500000 adds 25. Zero amounts add nothing.
-                        Select Case X("leftperiodday")
+                        Select Case Y("leftperiodday")
                             Case Is < 16
-                                varidD = varidD + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidD = varidD + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 31
-                                varidL = varidL + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidL = varidL + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 61
-                                varidG = varidG + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidG = varidG + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 91
-                                varidK = varidK + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidK = varidK + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 181
-                                varidJ = varidJ + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidJ = varidJ + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 365
-                                varidA = varidA + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidA = varidA + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 730
-                                varidB = varidB + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidB = varidB + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 1095
-                                varidE = varidE + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidE = varidE + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 1460
-                                varidF = varidF + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidF = varidF + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is < 1825
-                                varidH = varidH + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidH = varidH + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                             Case Is >= 1825
-                                varidI = varidI + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                                varidI = varidI + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                         End Select
                     Else
-                        varidD = varidD + IIf(X("depamt") = 0, 0, Math.Abs(X("depamt")) / 100000)
+                        varidD = varidD + IIf(Y("depamt") = 0, 0, Math.Abs(Y("depamt")) / 100000)
                     End If
+                  Next
                 End If
-                ' Each positive bucket total is weighted by its percentage from the first mapping
+                ' Each positive bucket total is weighted by its percentage from this mapping
                 ' row. A total of 25 with b1_15 = 40 becomes 10. Totals of zero or below are left
                 ' as they are. The first bucket takes its percentage from b1_15 but is written to
                 ' b0_15.
-                If varidD > 0 Then varidD = (varidD * Rs_Rep.Rows(0)("b1_15")) / 100
-                If varidL > 0 Then varidL = (varidL * Rs_Rep.Rows(0)("b16_30")) / 100
-                If varidG > 0 Then varidG = (varidG * Rs_Rep.Rows(0)("b31_60")) / 100
-                If varidK > 0 Then varidK = (varidK * Rs_Rep.Rows(0)("b61_90")) / 100
-                If varidJ > 0 Then varidJ = (varidJ * Rs_Rep.Rows(0)("b91_180")) / 100
-                If varidA > 0 Then varidA = (varidA * Rs_Rep.Rows(0)("b181_365")) / 100
-                If varidB > 0 Then varidB = (varidB * Rs_Rep.Rows(0)("b1_2")) / 100
-                If varidE > 0 Then varidE = (varidE * Rs_Rep.Rows(0)("b2_3")) / 100
-                If varidF > 0 Then varidF = (varidF * Rs_Rep.Rows(0)("b3_4")) / 100
-                If varidH > 0 Then varidH = (varidH * Rs_Rep.Rows(0)("b4_5")) / 100
-                If varidI > 0 Then varidI = (varidI * Rs_Rep.Rows(0)("b5above")) / 100
+                If varidD > 0 Then varidD = (varidD * X("b1_15")) / 100
+                If varidL > 0 Then varidL = (varidL * X("b16_30")) / 100
+                If varidG > 0 Then varidG = (varidG * X("b31_60")) / 100
+                If varidK > 0 Then varidK = (varidK * X("b61_90")) / 100
+                If varidJ > 0 Then varidJ = (varidJ * X("b91_180")) / 100
+                If varidA > 0 Then varidA = (varidA * X("b181_365")) / 100
+                If varidB > 0 Then varidB = (varidB * X("b1_2")) / 100
+                If varidE > 0 Then varidE = (varidE * X("b2_3")) / 100
+                If varidF > 0 Then varidF = (varidF * X("b3_4")) / 100
+                If varidH > 0 Then varidH = (varidH * X("b4_5")) / 100
+                If varidI > 0 Then varidI = (varidI * X("b5above")) / 100
 
                 ' The rows read here give the table whose columns the new report row takes.
                 varSQL = dbHelper.GetSelectQuery("almreport") & " WHERE ALMREPNO =" & ALMRepNo
                 Rs_ALM = OpenDataTable(varSQL, "almreport", True)
                 R = Rs_ALM.NewRow
-                ' The row takes its ALMNo and Description from the first mapping row, the same row
+                ' The row takes its ALMNo and Description from this mapping row, the same row
                 ' that gave the percentages.
-                R("ALMNo") = CInt(Rs_Rep.Rows(0)("ALMNo"))
+                R("ALMNo") = CInt(X("ALMNo"))
                 R("ALMRepNo") = Val(ALMRepNo)
-                R("Description") = Rs_Rep.Rows(0)("Description")
+                R("Description") = X("Description")
                 R("b0_15") = varidD
                 R("b16_30") = varidL
                 R("b31_60") = varidG
@@ -231,6 +237,7 @@ Partial Public Class dALM
                 R("b4_5") = varidH
                 R("b5above") = varidI
 
+                Rs_ALM.Rows.Add(R)
                 varUpdated = UpdateDataTable(Rs_ALM, True)
             Next
             getDepositRec = True
