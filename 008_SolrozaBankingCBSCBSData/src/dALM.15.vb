@@ -316,7 +316,7 @@ Partial Public Class dALM
                                 ' the first band.
                                 c2 = c2 + IIf(varPrinciple = 0, 0, Math.Abs(varPrinciple) / 100000)
                             End If
-                            odtlm.Rows.Add(odrALM)
+                            If odrALM.RowState = DataRowState.Detached Then odtlm.Rows.Add(odrALM)
                         Next
                     End If
 
@@ -335,7 +335,7 @@ Partial Public Class dALM
                     If c5above > 0 Then c5above = (c5above * odr("b5above")) / 100
 
                     mSelSQL = dbHelper.GetSelectQuery("almreport") & " where almrepno =" & ALMRepNo
-                    odtALM = OpenDataTable(mSelSQL, TableName, True)
+                    odtALM = OpenDataTable(mSelSQL, "almreport", True)
 
                     odrALM1 = odtALM.NewRow
                     odrALM1("ALMNo") = CInt(odr("ALMNo"))
@@ -353,6 +353,7 @@ Partial Public Class dALM
                     odrALM1("b3_4") = c3_4
                     odrALM1("b4_5") = c4_5
                     odrALM1("b5above") = c5above
+                    odtALM.Rows.Add(odrALM1)
 
                     ' A failed save stops the run and returns False, and later mapping rows are
                     ' not processed.
