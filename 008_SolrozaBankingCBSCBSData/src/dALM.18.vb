@@ -120,9 +120,9 @@ Partial Public Class dALM
                 If Not Calc(strTmp, Amt) Then
                     Exit Function
                 End If
-                ' The loop ends when the scan reached the end of the text, whether or not a
-                ' closing parenthesis was found.
-                If i >= k Then Exit Do
+                ' The loop ends when the scan passed the end of the text without finding a
+                ' closing parenthesis.
+                If i > k Then Exit Do
                 strWork = Left(strWork, iLeft - 1) & Amt & Right(strWork, Len(strWork) - j)
             Loop
             strFormula = True
@@ -163,6 +163,8 @@ Partial Public Class dALM
                             strSign = Mid(strCal, CInt(i), 1)
                             bFirst = False
                             lp = CShort(i)
+                        ElseIf i = lp + 1 Then
+                            ' An operator right after another one is the sign of the right operand.
                         Else
                             dRight = Val(Mid(strCal, lp + 1, i - (lp + 1)))
                             ' lp is set to the character before the second operator, so the
@@ -192,6 +194,8 @@ Partial Public Class dALM
                         Else
                             FinVal = 0
                         End If
+                    Case Else
+                        FinVal = dRight
                 End Select
                 If i >= Len(strCal) Then Exit Do
                 dLeft = 0
@@ -336,7 +340,7 @@ Public Class dAltFriday
             Dim strSQL As String
             strSQL = "DELETE FROM FRIDAYDATE WHERE BASEDT = '" & Format(mP1, SQLDATEFORMAT(False)) & "'"
             ExecuteQuery(strSQL, True, 180)
-            Exit Function
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteBaseFriday", gModuleName, True)
         End Try
