@@ -45,7 +45,7 @@ Partial Public Class dALM
                 ArrPeriod(i) = arrValue(1)
             Next
 
-            For i As Short = UBound(arr) - 1 To 12
+            For i As Short = UBound(arr) To 12
                 ArrRow(i) = 0
                 ArrPeriod(i) = 0
             Next
@@ -57,7 +57,7 @@ Partial Public Class dALM
                 ArrCol(i) = arr(i)
             Next
 
-            For i As Short = UBound(arr) - 1 To 12
+            For i As Short = UBound(arr) To 12
                 ArrCol(i) = 0
             Next
 
@@ -308,6 +308,9 @@ Partial Public Class dALM
                     CType(.ReportDefinition.Areas(1).Sections(0).ReportObjects("VerTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Scheme"
 
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return rcl.m_Report
