@@ -35,6 +35,15 @@ Partial Public Class dALM
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             End If
                             RowHead(Counter) = "Upto " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
+                            If Val(ArrRow(Counter + 1)) = 0 Then
+                                If DBType = DataBaseTypeEnum.ORACLE Then
+                                    RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                Else
+                                    RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                End If
+                                RowHead(Counter + 1) = "More than " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
+                                Counter = Counter + 1
+                            End If
 
                         Case 1 To 10
 
@@ -44,7 +53,7 @@ Partial Public Class dALM
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
                             End If
 
-                            RowHead(Counter) = ArrRow(Counter - 1) + 1 & IIf(ArrPeriod(Counter - 1) = 0, "D", "M")
+                            RowHead(Counter) = ArrRow(Counter - 1) & IIf(ArrPeriod(Counter - 1) = 0, "D", "M")
 
                             If Val(ArrRow(Counter)) <> 0 Then
                                 If DBType = DataBaseTypeEnum.ORACLE Then
@@ -74,10 +83,10 @@ Partial Public Class dALM
                         ' and the open-ended band at index 12.
                         Case 11
                             If DBType = DataBaseTypeEnum.ORACLE Then
-                                RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
+                                RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
                                                         " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
-                                RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
+                                RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
                                                         " and DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             End If
 
@@ -134,6 +143,12 @@ Partial Public Class dALM
                             ' Headings carry the band index in parentheses, for example "(0) Upto
                             ' 1000".
                             ColHead(Counter) = "(" & Counter & ")" & " Upto " & ArrCol(Counter)
+                            If Val(ArrCol(Counter + 1)) = 0 Then
+                                ColCondition(Counter + 1) = amountstr & " >= " & Val(ArrCol(Counter)) + 1
+                                ColConditionOvd(Counter + 1) = "(" & AmountStrOvd & ")" & " >= " & Val(ArrCol(Counter)) + 1
+                                ColHead(Counter + 1) = "(" & Counter + 1 & ") More than " & Val(ArrCol(Counter)) + 1
+                                Counter = Counter + 1
+                            End If
                         Case 1 To 10
                             ColCondition(Counter) = amountstr & " >= " & Val(ArrCol(Counter - 1)) + 1
                             ColConditionOvd(Counter) = "(" & AmountStrOvd & ")" & " >= " & Val(ArrCol(Counter - 1)) + 1
