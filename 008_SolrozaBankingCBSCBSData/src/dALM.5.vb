@@ -73,7 +73,7 @@ Partial Public Class dALM
             For i = 0 To UBound(varTmp) - 1
                 ArrRow(i) = varTmp(i)
             Next
-            For i = UBound(varTmp) - 1 To 12
+            For i = UBound(varTmp) To 12
                 ArrRow(i) = 0
             Next
             varTmp = Split(varColHead, "|")
@@ -82,7 +82,7 @@ Partial Public Class dALM
                 ArrCol(i) = varCol(0)
                 ArrPeriod(i) = varCol(1)
             Next
-            For i = UBound(varTmp) - 1 To 12
+            For i = UBound(varTmp) To 12
                 ArrCol(i) = 0
                 ArrPeriod(i) = 0
             Next
@@ -296,7 +296,7 @@ Partial Public Class dALM
                                 rowData.Item("Scheme") = tblTmp.Rows(0).Item("Scheme")
                                 rowData.Item("AccountName") = tblTmp.Rows(0).Item("AccountName")
                                 rowData.Item("RepIndex") = Mflag
-                                rowData.Item(i) = IIf(IsDBNull(rowData.Item(i)), 0, rowData.Item(i)) + tblTmp.Rows(0).Item("depamt")
+                                rowData.Item(i) = IIf(IsDBNull(rowData.Item(i)), 0, rowData.Item(i)) + tblTmp.Compute("Sum(depamt)", "")
                                 rowData.Item(i + 17) = tblTmp.Compute("Sum(totrec)", "")
                             Else
                                 rowData.Item("RwHead") = RowHead(Mflag)
@@ -388,6 +388,8 @@ Partial Public Class dALM
                 End With
 
 
+            Else
+                blndata = False : Return Nothing
             End If
 
             blndata = True
