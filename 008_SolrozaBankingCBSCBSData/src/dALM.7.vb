@@ -50,7 +50,7 @@ Partial Public Class dALM
                     strfil = " "
             End Select
 
-            If WorkingDate <> trnDate Then
+            If Not IsNothing(trnDate) AndAlso WorkingDate <> trnDate Then
                 intMonth = 1
                 strtrn = GetDateStringForSQL(trnDate, False)
             Else
@@ -64,7 +64,7 @@ Partial Public Class dALM
                 ArrRow(RowIndex) = varArr(RowIndex)
             Next
 
-            For RowIndex = UBound(varArr) - 1 To 12
+            For RowIndex = UBound(varArr) To 12
                 ArrRow(RowIndex) = 0
             Next
 
@@ -73,7 +73,7 @@ Partial Public Class dALM
                 ArrCol(ColIndex) = varArr(ColIndex)
             Next
 
-            For ColIndex = UBound(varArr) - 1 To 12
+            For ColIndex = UBound(varArr) To 12
                 ArrCol(ColIndex) = 0
             Next
 
@@ -153,7 +153,7 @@ Partial Public Class dALM
                                     strSQL = " select nvl(sum(" & strIntRecVar & "),0) as DepAmt, nvl(count(*),0) as TotRec, a.scheme, " & _
                                            " c.AccountName from DepositMaster a,accounts b, accounttype c " & _
                                            " Where a.Acno = b.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) And a.scheme = c.Code And nvl(b.Status,0) <> 9 And nvl(a.status,0) <>9 " & _
-                                           " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                           " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                     'the deposit account not is overdue(inspite of overdue calculation parameter)
@@ -161,7 +161,7 @@ Partial Public Class dALM
                                     strSQL = " select nvl(sum(" & strIntDueVar & "),0) as DepAmt, nvl(count(*),0) as TotRec, a.scheme, " & _
                                       " c.AccountName from DepositMaster a,accounts b, accounttype c " & _
                                       " Where a.Acno = b.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) And a.scheme = c.Code And nvl(b.Status,0) <> 9 And nvl(a.status,0) <>9 " & _
-                                      " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                      " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                     'Overdue and NonOverDue
@@ -169,7 +169,7 @@ Partial Public Class dALM
                                     strSQL = " select nvl(sum(" & strIntRecVar & "),0) as DepAmt, nvl(count(*),0) as TotRec, a.scheme, " & _
                                       " c.AccountName from DepositMaster a,accounts b, accounttype c " & _
                                       " Where a.Acno = b.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) And a.scheme = c.Code And nvl(b.Status,0) <> 9 And nvl(a.status,0) <>9 " & _
-                                      " and " & mAcFilter & " and OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                      " and " & mAcFilter & " and OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                     strSQL = strSQL & " Union all "
@@ -178,7 +178,7 @@ Partial Public Class dALM
                                     strSQL = strSQL & " select nvl(sum(" & strIntDueVar & "),0) as DepAmt, nvl(count(*),0) as TotRec, a.scheme, " & _
                                        " c.AccountName from DepositMaster a,accounts b, accounttype c " & _
                                        " Where a.Acno = b.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) And a.scheme = c.Code And nvl(b.Status,0) <> 9 And nvl(a.status,0) <>9 " & _
-                                       " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                       " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
                                 End If
 
 
@@ -194,7 +194,7 @@ Partial Public Class dALM
                                             " from DepositMaster a, accounttype b, accounts c " & _
                                             " Where a.Scheme = b.Code And a.Acno = c.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) and " & mAcFilter & _
                                             " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and nvl(c.status,0)<>9 and nvl(a.status,0) <>9 " & _
-                                            " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                            " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
 
                                 ElseIf intODue = 1 Then
 
@@ -206,7 +206,7 @@ Partial Public Class dALM
                                            " from DepositMaster a, accounttype b, accounts c " & _
                                            " Where a.Scheme = b.Code and UPPER(c.currencycode) = UPPER(b.currencycode) And a.Acno = c.Acno and " & mAcFilter & _
                                            " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and nvl(c.status,0)<>9 and nvl(a.status,0) <>9 " & _
-                                           " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                           " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
 
                                 ElseIf intODue = 2 Then
 
@@ -216,7 +216,7 @@ Partial Public Class dALM
                                             " from DepositMaster a, accounttype b, accounts c " & _
                                             " Where a.Scheme = b.Code And a.Acno = c.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) and " & mAcFilter & _
                                             " and a.OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and nvl(c.status,0)<>9 and nvl(a.status,0) <>9 " & _
-                                            " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme")
+                                            " and a.scheme= " & rowVar("Scheme")
 
                                     strSQL = strSQL & " union all "
 
@@ -226,7 +226,7 @@ Partial Public Class dALM
                                             " from DepositMaster a, accounttype b, accounts c " & _
                                             " Where a.Scheme = b.Code And a.Acno = c.Acno and UPPER(c.currencycode) = UPPER(b.currencycode) and " & mAcFilter & _
                                             " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and nvl(c.status,0)<>9 and nvl(a.status,0) <>9 " & _
-                                            " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                            " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
                                 End If
                             End If
 
@@ -241,7 +241,7 @@ Partial Public Class dALM
                                     strSQL = strSQL & _
                                           "from DepositMaster a,accounts b, accounttype c " & _
                                           " Where a.Acno = b.Acno and c.currencycode = b.currencycode  And a.scheme = c.Code And IsNull(b.Status,0) <> 9  and " & mAcFilter & " and " & strfil & _
-                                          RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & _
+                                          RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & rowVar("Scheme") & _
                                           " and a.dateofdeposit<='" & strtrn & "'" & _
                                           " and (a.Renewaldate<='" & strtrn & "'  or a.renewaldate is null ) " & _
                                           " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9))) "
@@ -258,7 +258,7 @@ Partial Public Class dALM
                                         " and a.dateofdeposit<='" & strtrn & "'" & _
                                         " and (a.Renewaldate<='" & strtrn & "'  or a.renewaldate is null ) " & _
                                         " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
-                                        " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                        " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
                                     ElseIf intODue = 1 Then
                                         strSQL = strSQL & _
@@ -268,7 +268,7 @@ Partial Public Class dALM
                                            " And a.scheme = c.Code And IsNull(b.Status,0) <> 9 and " & mAcFilter & " and " & strfil & _
                                            RowCondition(RowIndex) & _
                                            " and " & ColCondition(ColIndex) & _
-                                           " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & _
+                                           " and scheme = " & rowVar("Scheme") & _
                                            " and a.dateofdeposit<='" & strtrn & "'" & _
                                            " and (a.Renewaldate<='" & strtrn & "'  or a.renewaldate is null ) " & _
                                            " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
@@ -283,7 +283,7 @@ Partial Public Class dALM
                                         " And a.scheme = c.Code And IsNull(b.Status,0) <> 9  and " & mAcFilter & " and OverdueDate is not null and " & _
                                         RowCondition(RowIndex) & _
                                         " and " & ColConditionOvd(ColIndex) & _
-                                        " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & _
+                                        " and scheme = " & rowVar("Scheme") & _
                                         " and a.dateofdeposit<='" & strtrn & "'" & _
                                         " and (a.Renewaldate<='" & strtrn & "'  or a.renewaldate is null ) " & _
                                         " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
@@ -298,7 +298,7 @@ Partial Public Class dALM
                                          " and " & mAcFilter & _
                                          " and OverdueDate is null and " & RowCondition(RowIndex) & _
                                          " and " & ColCondition(ColIndex) & _
-                                         " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & _
+                                         " and scheme = " & rowVar("Scheme") & _
                                          " and a.dateofdeposit<='" & strtrn & "'" & _
                                          " and (a.Renewaldate<='" & strtrn & "'  or a.renewaldate is null ) " & _
                                          " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
@@ -312,20 +312,20 @@ Partial Public Class dALM
                                         strSQL = " select isnull(sum(" & strIntRecVar & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                                  " c.AccountName from DepositMaster a ,accounts b, accounttype c " & _
                                                  " Where a.Acno = b.Acno and c.currencycode = b.currencycode  And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
-                                                 " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                 " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
                                     ElseIf intODue = 1 Then
                                         strSQL = " select isnull(sum(" & strIntDueVar & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                                  " c.AccountName from DepositMaster a ,accounts b, accounttype c " & _
                                                  " Where a.Acno = b.Acno and c.currencycode = b.currencycode  And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
-                                                 " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                 " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                     ElseIf intODue = 2 Then
                                         strSQL = " select isnull(sum(" & strIntRecVar & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                                 " c.AccountName from DepositMaster a ,accounts b, accounttype c " & _
                                                 " Where a.Acno = b.Acno and c.currencycode = b.currencycode  And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
-                                                " and " & mAcFilter & " and OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                " and " & mAcFilter & " and OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                         strSQL = strSQL & " Union all "
@@ -333,7 +333,7 @@ Partial Public Class dALM
                                         strSQL = strSQL & " select isnull(sum(" & strIntDueVar & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
                                                 " c.AccountName from DepositMaster a ,accounts b, accounttype c " & _
                                                 " Where a.Acno = b.Acno and c.currencycode = b.currencycode And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
-                                                " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
                                     End If
 
@@ -348,7 +348,7 @@ Partial Public Class dALM
                                             " a.Scheme , b.AlphaCode, b.AccountName " & _
                                             " from DepositMaster a, accounttype b, accounts c " & _
                                             " Where a.Scheme = b.Code and c.currencycode = b.currencycode And a.Acno = c.Acno " & _
-                                            " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and isNull(c.status,0)<>9 and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & _
+                                            " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and isNull(c.status,0)<>9 and a.scheme= " & rowVar("Scheme") & _
                                             " and a.depositdate<='" & strtrn & "'" & _
                                             " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
                                             " order by a.acno"
@@ -360,7 +360,7 @@ Partial Public Class dALM
                                           " a.Scheme , b.AlphaCode, b.AccountName " & _
                                           " from DepositMaster a, accounttype b, accounts c " & _
                                           " Where a.Scheme = b.Code and c.currencycode = b.currencycode And a.Acno = c.Acno " & _
-                                          " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & _
+                                          " and " & mAcFilter & " and " & strfil & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & rowVar("Scheme") & _
                                           " and a.depositdate<='" & strtrn & "'" & _
                                           " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
                                           " order by a.acno"
@@ -372,7 +372,7 @@ Partial Public Class dALM
                                            " a.Scheme , b.AlphaCode, b.AccountName " & _
                                            " from DepositMaster a, accounttype b, accounts c " & _
                                            " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
-                                           " and " & mAcFilter & " and a.OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & _
+                                           " and " & mAcFilter & " and a.OverdueDate is not null and " & RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & rowVar("Scheme") & _
                                            " and a.depositdate<='" & strtrn & "'" & _
                                            " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) "
 
@@ -383,7 +383,7 @@ Partial Public Class dALM
                                            " " & strIntRecVar & " as Balance, a.Scheme , b.AlphaCode, b.AccountName " & _
                                            " from DepositMaster a, accounttype b, accounts c " & _
                                            " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
-                                           " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & _
+                                           " and " & mAcFilter & " and OverdueDate is null and " & RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and a.scheme= " & rowVar("Scheme") & _
                                            " and a.depositdate<='" & strtrn & "'" & _
                                            " and ((IsNull(a.Status,0)=9 and (a.closingdate>'" & strtrn & "')) or (a.closingdate is null and IsNull(a.status,0)<>9)) " & _
                                            " order by a.acno"
@@ -399,7 +399,7 @@ Partial Public Class dALM
                                            " Where a.Acno = b.Acno and c.currencycode = b.currencycode And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
                                            " and " & mAcFilter & " and " & strfil & _
                                            RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & _
-                                           adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                           rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
                                 ElseIf intODue = 1 Then
                                     strSQL = " select isnull(sum(" & strIntDueVar & "),0) as DepAmt, isnull(count(*),0) as TotRec, a.scheme, " & _
@@ -407,7 +407,7 @@ Partial Public Class dALM
                                                 " Where a.Acno = b.Acno and c.currencycode = b.currencycode And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
                                                 " and " & mAcFilter & " and " & strfil & _
                                                 RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & _
-                                                adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                 ElseIf intODue = 2 Then
@@ -416,7 +416,7 @@ Partial Public Class dALM
                                               " Where a.Acno = b.Acno and c.currencycode = b.currencycode And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
                                               " and " & mAcFilter & " and OverdueDate is not null and " & _
                                               RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and scheme = " & _
-                                              adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                              rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
 
                                     strSQL = strSQL & " Union all "
@@ -426,7 +426,7 @@ Partial Public Class dALM
                                                  " Where a.Acno = b.Acno and c.currencycode = b.currencycode And a.scheme = c.Code And IsNull(b.Status,0) <> 9 And IsNull(a.status,0) <>9 " & _
                                                  " and " & mAcFilter & " and OverdueDate is null and " & _
                                                  RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and scheme = " & _
-                                                 adoTemp2.Rows(0).Item("Scheme") & " group by a.scheme, c.AccountName "
+                                                 rowVar("Scheme") & " group by a.scheme, c.AccountName "
 
                                 End If
 
@@ -442,7 +442,7 @@ Partial Public Class dALM
                                             " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
                                             " and " & mAcFilter & " and " & strfil & _
                                             RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and IsNull(c.status,0)<>9 and IsNull(a.status,0) <>9 " & _
-                                            " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                            " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
 
 
                                 ElseIf intODue = 1 Then
@@ -455,7 +455,7 @@ Partial Public Class dALM
                                           " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
                                           " and " & mAcFilter & " and " & strfil & _
                                           RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and IsNull(a.status,0) <>9 " & _
-                                          " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                          " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
 
 
                                 ElseIf intODue = 2 Then
@@ -468,7 +468,7 @@ Partial Public Class dALM
                                                 " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
                                                 " and " & mAcFilter & " and a.OverdueDate is not null and " & _
                                                 RowCondition(RowIndex) & " and " & ColConditionOvd(ColIndex) & " and IsNull(c.status,0)<>9 and IsNull(a.status,0) <>9 " & _
-                                                " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme")
+                                                " and a.scheme= " & rowVar("Scheme")
 
                                     strSQL = strSQL & " union all "
 
@@ -481,7 +481,7 @@ Partial Public Class dALM
                                                 " Where a.Scheme = b.Code And a.Acno = c.Acno and c.currencycode = b.currencycode " & _
                                                 " and " & mAcFilter & " and OverdueDate is null and " & _
                                                 RowCondition(RowIndex) & " and " & ColCondition(ColIndex) & " and IsNull(c.status,0)<>9 and IsNull(a.status,0) <>9 " & _
-                                                " and a.scheme= " & adoTemp2.Rows(0).Item("Scheme") & " order by a.acno"
+                                                " and a.scheme= " & rowVar("Scheme") & " order by a.acno"
 
                                 End If
                             End If
@@ -516,9 +516,9 @@ Partial Public Class dALM
                                     rowNew("DepNo") = dtrow("SerialNumber")
                                     rowNew("depdate") = dtrow("depositdate")
                                     rowNew("DepAmount") = dtrow("DepositAmount")
-                                    rowNew("MatDate") = adoTable1.Rows(0).Item("maturitydate")
-                                    rowNew("MatAmount") = adoTable1.Rows(0).Item("MaturityAmount")
-                                    rowNew("Balance") = adoTable1.Rows(0).Item("Balance")
+                                    rowNew("MatDate") = dtrow("maturitydate")
+                                    rowNew("MatAmount") = dtrow("MaturityAmount")
+                                    rowNew("Balance") = dtrow("Balance")
                                     adoTemp1.Rows.Add(rowNew)
                                     blnAdd = False
                                 End If
@@ -528,6 +528,7 @@ Partial Public Class dALM
                         Else
 
                             If intIndividual = 1 Then
+                                rowNew = adoTemp1.NewRow
                                 rowNew("RwHead") = RowHead(RowIndex)
                                 depVar = adoTemp2.Select("Scheme=" & rowVar("Scheme"))
 
@@ -542,6 +543,7 @@ Partial Public Class dALM
                                 rowNew("RepIndex") = RowIndex
                                 rowNew(ColIndex) = 0
                                 rowNew(ColIndex + 17) = 0
+                                adoTemp1.Rows.Add(rowNew)
                                 blnAdd = True
                             Else
                                 blnAdd = False
