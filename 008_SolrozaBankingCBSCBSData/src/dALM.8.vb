@@ -324,7 +324,7 @@ Partial Public Class dALM : Inherits DataCommon
                                                         " 1 as NumberOfInst, 0 as DueInst, 1 as PaidInst,  " & _
                                                         " 1 As InstFreq, 1 as InstallmentType, max(RenewalDate)  as loanmaturitydate, min(SanctionDate) as OpenDate  " & _
                                                         " from limitaccount l,accounts a where l.acno = a.acno and a.basetype = 4 and  " & _
-                                                        " l.status <> 9 and cast(L.Acno as varchar) = " & row.Item("AcNo")
+                                                        " l.status <> 9 and cast(L.Acno as varchar) = '" & row.Item("AcNo") & "'"
                         ' Per-row investment detail matched on the prefixed key. Principle is the
                         ' balance, the maturity date serves as both next and maturity date, and it
                         ' is one instalment with none due.
@@ -359,11 +359,11 @@ Partial Public Class dALM : Inherits DataCommon
                     If blnInvestmentData = True Then
                         invadselact = OpenDataTableIB(strInvQuery)
                         For intCount = 0 To invadselact.Rows.Count - 1
-                            adselact.Rows.Add(adselact.NewRow)
+                            adselact.Rows.InsertAt(adselact.NewRow, intCount)
                             For ccAct = 0 To adselact.Columns.Count - 1
                                 ' Same positional copy: the investment detail query must list its
                                 ' columns in the loan detail query's order.
-                                adselact.Rows(adselact.Rows.Count - 1)(ccAct) = invadselact.Rows(intCount)(ccAct)
+                                adselact.Rows(intCount)(ccAct) = invadselact.Rows(intCount)(ccAct)
                             Next
                         Next
                     End If
@@ -477,6 +477,7 @@ Partial Public Class dALM : Inherits DataCommon
                     ' Types 5 and 6 pick the row by maturity: the first period cut-off on or after
                     ' the maturity date.
                     If intReportType = 5 Or intReportType = 6 Then
+                        If Not IsDate(varMaturityDate) Then varMaturityDate = row.Item("OpenDate")
 
                         For intCount = 0 To 11
                             If CDate(varDate(intCount)) >= CDate(varMaturityDate) Then
@@ -557,7 +558,7 @@ Partial Public Class dALM : Inherits DataCommon
                         ' column holding the maturity date. If that column is 0, it replaces the
                         ' overdue amount already placed there.
                         If intMatDate = 1 Then
-                            If IsDBNull(varMaturityDate) Then
+                            If IsDBNull(varMaturityDate) OrElse Not IsDate(varMaturityDate) Then
                                 varMaturityDate = varCalDueDate
                                 ' When maturity is NULL, column 0 is cleared and the maturity date
                                 ' is rebuilt from the due date by adding the remaining
