@@ -51,7 +51,7 @@ Partial Public Class dALM
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         ' Months count as 30 days. For example, a limit of 3 with a month flag
                         ' becomes 90, and its heading is "3M".
-                        RowCondition(0) = " (to_date('" & DateText & "') - MaturityDate) < " & IIf(ArrPeriod(0) = 0, Val(ArrRow(0)), Val(ArrRow(0)) * 30)
+                        RowCondition(0) = " (MaturityDate - to_date('" & DateText & "')) < " & IIf(ArrPeriod(0) = 0, Val(ArrRow(0)), Val(ArrRow(0)) * 30)
                     Else
                         RowCondition(0) = " DateDiff(dd,'" & DateText & "', MaturityDate) < " & IIf(ArrPeriod(0) = 0, Val(ArrRow(0)), Val(ArrRow(0)) * 30)
                     End If
@@ -59,7 +59,7 @@ Partial Public Class dALM
                     For ind = 1 To 11
                         If Val(ArrRow(ind)) = 0 Then Exit For
                         If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                            RowCondition(ind) = " (to_date('" & DateText & "') - MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30) & " and (to_date('" & DateText & "') - MaturityDate) < " & IIf(ArrPeriod(ind) = 0, Val(ArrRow(ind)), Val(ArrRow(ind)) * 30)
+                            RowCondition(ind) = " (MaturityDate - to_date('" & DateText & "')) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30) & " and (MaturityDate - to_date('" & DateText & "')) < " & IIf(ArrPeriod(ind) = 0, Val(ArrRow(ind)), Val(ArrRow(ind)) * 30)
                         Else
                             RowCondition(ind) = " DateDiff(dd,'" & DateText & "',MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30) & " and DateDiff(dd,'" & DateText & "',MaturityDate) < " & IIf(ArrPeriod(ind) = 0, Val(ArrRow(ind)), Val(ArrRow(ind)) * 30)
                         End If
@@ -68,7 +68,7 @@ Partial Public Class dALM
                         RowHead(ind) = ArrRow(ind - 1) & IIf(ArrPeriod(ind - 1) = 0, "D", "M") & " To " & ArrRow(ind) & IIf(ArrPeriod(ind) = 0, "D", "M")
                     Next
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        RowCondition(ind) = " (to_date('" & DateText & "') - MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30)
+                        RowCondition(ind) = " (MaturityDate - to_date('" & DateText & "')) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30)
                     Else
                         RowCondition(ind) = " DateDiff(dd,'" & DateText & "',MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrRow(ind - 1)), Val(ArrRow(ind - 1)) * 30)
                     End If
@@ -96,7 +96,7 @@ Partial Public Class dALM
                 Case 1, 3, 7
                     Dim DateText As String = QuotedDateText(WorkingDate)
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        ColCondition(0) = " (to_date('" & DateText & "') - MaturityDate) < " & IIf(ArrPeriod(0) = 0, Val(ArrCol(0)), Val(ArrCol(0)) * 30)
+                        ColCondition(0) = " (MaturityDate - to_date('" & DateText & "')) < " & IIf(ArrPeriod(0) = 0, Val(ArrCol(0)), Val(ArrCol(0)) * 30)
                     Else
                         ColCondition(0) = " DateDiff(dd,'" & DateText & "', MaturityDate) < " & IIf(ArrPeriod(0) = 0, Val(ArrCol(0)), Val(ArrCol(0)) * 30)
                     End If
@@ -104,14 +104,14 @@ Partial Public Class dALM
                     For ind = 1 To 11
                         If Val(ArrCol(ind)) = 0 Then Exit For
                         If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                            ColCondition(ind) = " (to_date('" & DateText & "') - MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30) & " and (to_date('" & DateText & "') - MaturityDate) < " & IIf(ArrPeriod(ind) = 0, Val(ArrCol(ind)), Val(ArrCol(ind)) * 30)
+                            ColCondition(ind) = " (MaturityDate - to_date('" & DateText & "')) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30) & " and (MaturityDate - to_date('" & DateText & "')) < " & IIf(ArrPeriod(ind) = 0, Val(ArrCol(ind)), Val(ArrCol(ind)) * 30)
                         Else
                             ColCondition(ind) = " DateDiff(dd,'" & DateText & "',MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30) & " and DateDiff(dd,'" & DateText & "',MaturityDate) < " & IIf(ArrPeriod(ind) = 0, Val(ArrCol(ind)), Val(ArrCol(ind)) * 30)
                         End If
                         ColHead(ind) = ArrCol(ind - 1) & IIf(ArrPeriod(ind - 1) = 0, "D", "M") & " To " & ArrCol(ind) & IIf(ArrPeriod(ind) = 0, "D", "M")
                     Next
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        ColCondition(ind) = " (to_date('" & DateText & "') - MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30)
+                        ColCondition(ind) = " (MaturityDate - to_date('" & DateText & "')) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30)
                     Else
                         ColCondition(ind) = " DateDiff(dd,'" & DateText & "',MaturityDate) >= " & IIf(ArrPeriod(ind - 1) = 0, Val(ArrCol(ind - 1)), Val(ArrCol(ind - 1)) * 30)
                     End If
