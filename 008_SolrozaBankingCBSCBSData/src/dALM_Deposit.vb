@@ -26,6 +26,7 @@ Partial Public Class dALM
             sCondition = sCondition & " and a.depositdate between '" + CDate(varStDepDate).ToString(SQLDATEFORMAT(False)) + "' and '" + CDate(varEnDepDate).ToString(SQLDATEFORMAT(False)) + "'"
             ' The upper amount bound is strict: with curEnDepAmt 50000, a deposit of exactly 50000
             ' is left out. The other ranges use between, which keeps both ends.
+            sCondition = sCondition & " and a.depositamount >= " & curStDepAmt
             sCondition = sCondition & " and a.depositamount < " & CDec(curEnDepAmt)
             sCondition = sCondition & " and a.branchcode between " & lngStBranch & " and " & lngEnBranch & " and a.scheme between " & intStAcType & " and " & intEnAcType
 
@@ -105,6 +106,9 @@ Partial Public Class dALM
                 CType(oCR.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtReptitle"), TextObject).Text = "Deposit Query " & IIf(intDepClub = 0, " Deposit No Wise ", IIf(intDepClub = 1, " A/c No Wise ", " Customer No Wise ")) & " Report (" & IIf(detSumm = 1, " Detail ", " Summary ") & ") For Branch " & lngStBranch & " to " & lngEnBranch & " , AcType " & sStAcType & " to " & sEnAcType & " , " & " Deposit Date " & CDate(varStDepDate).ToString("dd/MMM/yyyy") & " To " & CDate(varEnDepDate).ToString("dd/MMM/yyyy") & " AS On " & WorkingDate.ToString("dd/MMM/yyyy")
                 CType(oCR.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = "User ID" & userid & "/ Terminalid :" & terminalid
 
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return oCR.m_Report
