@@ -147,6 +147,7 @@ Partial Public Class dAML
                 ' day after the range serves as both opening and closing balance. With none of
                 ' those either, the account's own opening and clear balances are used.
                 If drBalances Is Nothing OrElse drBalances.Length = 0 Then
+                    dtTemp = Nothing
                     '-----IF ENDDT>WORKING
                     If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                         If pWorkingDate <> pTransStDate Then
