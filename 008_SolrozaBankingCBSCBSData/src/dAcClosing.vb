@@ -340,7 +340,9 @@ Public Class dAcClosing
                 If dtp.Rows(0).Item("UserDeptWiseAutho") = 1 Then
                     ' With Option Strict Off, a missing user gives Nothing here, which becomes 0
                     ' and leads to the empty table below.
-                    intUserdeptcode = ExecuteScalar("select userdeptcode from users where code=" & pSpr)
+                    Dim objUserdeptcode As Object = ExecuteScalar("select userdeptcode from users where code=" & pSpr)
+                    If objUserdeptcode Is Nothing OrElse IsDBNull(objUserdeptcode) Then objUserdeptcode = 0
+                    intUserdeptcode = objUserdeptcode
                     ' With department-wise authorisation on, only closings entered by users of the
                     ' same department as user pSpr are listed. A user without a department sees
                     ' nothing.
@@ -576,6 +578,7 @@ Public Class dAcClosing
              " and a.acno not in(select acno from markforacclose)" & _
              " group by a.acno having count(*) > " & intDays & ") b"
             ExecuteQuery(strsql)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetInwardReturnListForMarkAcclose", gModuleName)
         End Try
@@ -623,7 +626,7 @@ Public Class dAcClosing
             GetDateStringForSQL(dtQuearterSt) & "' and '" & _
               GetDateStringForSQL(dtQuearterEnd) & "'" & _
              " and a.acno not in(select acno from markforacclose) " & _
-             " GROUP BY TRNDATE,A.ACNO) b where datediff(day,b.trndate,'" & _
+             " GROUP BY A.ACNO) b where datediff(day,b.trndate,'" & _
              GetDateStringForSQL(dtTrndate) & "') > " & intDays & " ) c "
             ExecuteQuery(strsql)
             Return True
