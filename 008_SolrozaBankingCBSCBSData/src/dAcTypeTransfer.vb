@@ -30,11 +30,13 @@ Public Class dAcTypeTransfer
 		Dim bInsertUpdateRecord As Boolean = False
 		Try
 			
-			' On Oracle, every row in dt gets a new sequence value whatever its row state. On
+			' On Oracle, each added row in dt gets a new sequence value. On
 			' other databases Auto is not set here.
 			If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
 				For Each dr As DataRow In dt.Rows
-					dr("Auto") = GetNextSequenceValue("seq_ACTYPETRANSFER")
+					If dr.RowState = DataRowState.Added Then
+						dr("Auto") = GetNextSequenceValue("seq_ACTYPETRANSFER")
+					End If
 				Next
 			End If
 			bInsertUpdateRecord = UpdateDataTable(dt)
@@ -51,7 +53,9 @@ Public Class dAcTypeTransfer
 			
 			If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
 				For Each dr As DataRow In dt.Rows
-					dr("Auto") = GetNextSequenceValue("seq_ACTYPETRANSFER")
+					If dr.RowState = DataRowState.Added Then
+						dr("Auto") = GetNextSequenceValue("seq_ACTYPETRANSFER")
+					End If
 				Next
 			End If
 			bInsertUpdateRecord = UpdateDataTable(dt, StrSql, False)
