@@ -99,22 +99,22 @@ Protected Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dAccessLog"
                 Return False
             End If
 
-            If MySql.ToString.Contains("SQLQUERYLOG") Then
+            If MySql.ToString.ToUpper.Contains("SQLQUERYLOG") Then
                 mvarErrorStr = "SQLQueryLog Table can not be used in Query."
                 Return False
             End If
 
-            If MySql.ToString.Contains("DROP") OrElse _
-               MySql.ToString.Contains("TRUNCATE") OrElse _
-               MySql.ToString.Contains("DELETE ") OrElse _
-               MySql.ToString.Contains("ALTER") OrElse _
-               MySql.ToString.Contains("CREATE") OrElse _
-               MySql.ToString.Contains("SP_") OrElse _
+            If MySql.ToString.ToUpper.Contains("DROP") OrElse _
+               MySql.ToString.ToUpper.Contains("TRUNCATE") OrElse _
+               MySql.ToString.ToUpper.Contains("DELETE ") OrElse _
+               MySql.ToString.ToUpper.Contains("ALTER") OrElse _
+               MySql.ToString.ToUpper.Contains("CREATE") OrElse _
+               MySql.ToString.ToUpper.Contains("SP_") OrElse _
                MySql.ToString.Contains("@@") OrElse _
                MySql.ToString.Contains(";") OrElse _
-               MySql.ToString.Contains("SHUTDOWN") OrElse _
-                MySql.ToString.Contains("EXEC ") OrElse _
-                MySql.ToString.Contains("EXECUTE ") Then
+               MySql.ToString.ToUpper.Contains("SHUTDOWN") OrElse _
+                MySql.ToString.ToUpper.Contains("EXEC ") OrElse _
+                MySql.ToString.ToUpper.Contains("EXECUTE ") Then
 
                 If pQueryType = 1 Then
                     mvarErrorStr = "Only Select opration is Allowed"
