@@ -651,6 +651,19 @@ Public Class dAccountMaster
                         & " and acno < 9999000000000 and crdr > 3 and vouchertakenfrom = 183" _
                         & " AND TYPE <> 15" _
                         & " group by acno)  t where t.acno = am.acno "
+            If DBType = DataBaseTypeEnum.Oracle Then
+                sQuery = " update AccountMaster am set CrTurnOver = NVL(am.CrTurnOver,0) - " _
+                        & " (select NVL(sum(d.amount),0) from dailytransactions d " _
+                        & " where NVL(d.status,0) = 0 and NVL(d.authorised,0)=1 and " _
+                        & " d.type is not null and d.type < 26 " _
+                        & " and d.acno < 9999000000000 and d.crdr > 3 and d.vouchertakenfrom = 183" _
+                        & " AND d.TYPE <> 15 and d.acno = am.acno)" _
+                        & " where am.acno in (select acno from dailytransactions " _
+                        & " where NVL(status,0) = 0 and NVL(authorised,0)=1 and " _
+                        & " type is not null and type < 26 " _
+                        & " and acno < 9999000000000 and crdr > 3 and vouchertakenfrom = 183" _
+                        & " AND TYPE <> 15)"
+            End If
             ExecuteQuery(sQuery)
             ' Monthly turnover is cleared for every account, not just active ones, before the
             ' month is re-summed.
@@ -662,23 +675,23 @@ Public Class dAccountMaster
                 ' today's dailytransactions are added to it. Amount-Amount gives a zero of the
                 ' same type for the unused Cr or Dr column in each leg.
                 sQuery = " Update AccountMaster am  set (CrMonthlyTurnOver,DrMonthlyTurnOver) = " _
-                    & " (Select ab1.CrTot, ab1.DrTot " _
+                    & " (Select NVL(SUM(ab1.CrTot),0), NVL(SUM(ab1.DrTot),0) " _
                     & " From    (Select ab.AcNo,SUM(ab.Cr) CrTot,SUM(ab.Dr) DrTot " _
                     & "   From        (select acno,SUM(Amount) Cr,SUM(Amount-Amount) Dr from Trn" _
                     & GetMonthName(pWorkingDate.Month, True) & pWorkingDate.Year _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate between '" _
                     & GetDateStringForSQL(New DateTime(pWorkingDate.Year, pWorkingDate.Month, 1)) & "' and '" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr<4 " _
-                    & "group by acno        Union        select acno,SUM(Amount) Cr,SUM(Amount-Amount) Dr from Dailytransactions" _
+                    & "group by acno        Union all        select acno,SUM(Amount) Cr,SUM(Amount-Amount) Dr from Dailytransactions" _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate='" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr<4" _
                     & " group by acno" _
-                    & "        Union        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Trn" _
+                    & "        Union all        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Trn" _
                     & GetMonthName(pWorkingDate.Month, True) & pWorkingDate.Year _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate between '" _
                     & GetDateStringForSQL(New DateTime(pWorkingDate.Year, pWorkingDate.Month, 1)) & "' and '" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr>3 " _
-                    & "group by acno        Union        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Dailytransactions" _
+                    & "group by acno        Union all        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Dailytransactions" _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate='" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr>3" _
                     & " group by acno) ab" _
@@ -695,16 +708,16 @@ Public Class dAccountMaster
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate between '" _
                     & GetDateStringForSQL(New DateTime(pWorkingDate.Year, pWorkingDate.Month, 1)) & "' and '" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr<4 " _
-                    & "group by acno        Union        select acno,SUM(Amount) Cr,SUM(Amount-Amount) Dr from Dailytransactions" _
+                    & "group by acno        Union all        select acno,SUM(Amount) Cr,SUM(Amount-Amount) Dr from Dailytransactions" _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate='" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr<4" _
                     & " group by acno" _
-                    & "        Union        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Trn" _
+                    & "        Union all        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Trn" _
                     & GetMonthName(pWorkingDate.Month, True) & pWorkingDate.Year _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate between '" _
                     & GetDateStringForSQL(New DateTime(pWorkingDate.Year, pWorkingDate.Month, 1)) & "' and '" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr>3 " _
-                    & "group by acno        Union        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Dailytransactions" _
+                    & "group by acno        Union all        select acno,SUM(Amount-Amount) Cr,SUM(Amount) Dr from Dailytransactions" _
                     & " where Status=0 and Authorised=1 and type<26 " & strsql & " and TrnDate='" _
                     & GetDateStringForSQL(pWorkingDate) & "' and CrDr>3" _
                     & " group by acno) ab" _
@@ -987,7 +1000,7 @@ Public Class dAccountMaster
             ' On Oracle the statements are sent inside a begin/end block; on SQL Server they go as
             ' one batch.
             If DBType = DataBaseTypeEnum.Oracle Then
-                ExecuteQuery("begin " & sql.ToString & " end ")
+                ExecuteQuery("begin " & sql.ToString & " end;")
             Else
                 ExecuteQuery(sql.ToString)
             End If
@@ -1060,6 +1073,7 @@ Public Class dAccountMaster
         ' select is added and the Substring below throws.
         dtDate = DateSerial(sDate.Year, sDate.Month, 1)
         Dim strTmpTable As String
+        Dim strView As String = "vDepExcel" & Guid.NewGuid().ToString("N").Substring(0, 20)
         Try
 
             If DBType = DataBaseTypeEnum.Oracle Then
@@ -1080,7 +1094,7 @@ Public Class dAccountMaster
             Loop
             ' This cuts the trailing "union " left by the last pass of the loop.
             strTrn = sqlCommand.ToString.Substring(0, sqlCommand.ToString.Length - 6)
-            ExecuteQuery("Create View DepositExcelFileGeneration as " & strTrn)
+            ExecuteQuery("Create View " & strView & " as " & strTrn)
 
             ' SJCount is the number of joint names plus one, for the first holder. A Trn row is
             ' matched to a deposit when its date equals the renewal, deposit or deposit-made date.
@@ -1095,7 +1109,7 @@ Public Class dAccountMaster
                     & " DM.DepositDate DPSTDATE, DM.MaturityDate MATUREDATE, DM.InterestRate ROI, DM.AcNo SACNO, C.Code CUSTID, M.Trndate MTrnDate " _
                     & " Into " & _
                     strTmpTable _
-                    & " From DepositExcelFileGeneration M, Accounts A, Customer C " _
+                    & " From " & strView & " M, Accounts A, Customer C " _
                     & " Left Outer Join CustomerNames CN On C.Code = CN.Code  " _
                     & " Left Outer Join Cities CI On C.ResCityCode = CI.Code " _
                     & " Left Outer Join District DI On CI.RefDISTCode = DI.Code And LangId = 'en-GB' " _
@@ -1132,7 +1146,7 @@ Public Class dAccountMaster
             Try
                 ' The view is dropped even on failure. Errors from the drop are ignored so the
                 ' original error is the one raised.
-                ExecuteQuery("Drop View DepositExcelFileGeneration")
+                ExecuteQuery("Drop View " & strView)
             Catch ex1 As Exception
 
             End Try
