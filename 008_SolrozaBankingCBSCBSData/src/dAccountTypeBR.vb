@@ -433,22 +433,22 @@ Public Class dAccountTypeBR : Inherits DataCommon
                 & " (Select A.BorrowerAcType From AccountType A,AccountTypeBranchParameters B " _
                 & " where A.currencycode = '" & pCurrency.Replace("'", "''") & "' " _
                 & " And B.Code=A.Code And UPPER(B.CurrencyCode)=UPPER(A.CurrencyCode) And B.Live=1 And B.BranchCode=" & pBranchCode & " and basetype=" & pBaseType _
-                & " and a.Code in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and SubStr(acno,-6)='" & Right(pAcNo, 6) & "')) C " _
+                & " and a.Code in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and SubStr(acno,-6)='" & Val(Right(pAcNo, 6)).ToString("000000") & "')) C " _
                 & " where A.currencycode <> '" & pCurrency.Replace("'", "''") & "' " _
                 & " And B.Code=A.Code And UPPER(B.CurrencyCode)=UPPER(A.CurrencyCode) And B.Live=1 And B.BranchCode=" & pBranchCode _
                 & " and A.BorrowerAcType = C.BorrowerAcType  and basetype=" & pBaseType _
-                & " and a.Code not in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and SubStr(acno,-6)='" & Right(pAcNo, 6) & "')"
+                & " and a.Code not in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and SubStr(acno,-6)='" & Val(Right(pAcNo, 6)).ToString("000000") & "')"
             Else
                 vSqlStr = "Select A.Code,A.AlphaCode,A.BaseType,A.CurrencyCode,A.AccountName " _
                 & " From AccountType A,AccountTypeBranchParameters B, " _
                 & " (Select A.BorrowerAcType From AccountType A,AccountTypeBranchParameters B " _
                 & " where A.currencycode = '" & pCurrency.Replace("'", "''") & "' " _
                 & " And B.Code=A.Code And UPPER(B.CurrencyCode)=UPPER(A.CurrencyCode) And B.Live=1 And B.BranchCode=" & pBranchCode & " and basetype=" & pBaseType _
-                & " and a.Code in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and Right(acno,6)='" & Right(pAcNo, 6) & "')) C " _
+                & " and a.Code in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and Right(acno,6)='" & Val(Right(pAcNo, 6)).ToString("000000") & "')) C " _
                 & " where A.currencycode <> '" & pCurrency.Replace("'", "''") & "' " _
                 & " And B.Code=A.Code And UPPER(B.CurrencyCode)=UPPER(A.CurrencyCode) And B.Live=1 And B.BranchCode=" & pBranchCode _
                 & " and A.BorrowerAcType = C.BorrowerAcType  and basetype=" & pBaseType _
-                & " and a.Code not in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and Right(acno,6)='" & Right(pAcNo, 6) & "')"
+                & " and a.Code not in (select actype from accounts where customernumber=" & pCustNo & " and BranchCode=" & pBranchCode & " and basetype=" & pBaseType & " and Right(acno,6)='" & Val(Right(pAcNo, 6)).ToString("000000") & "')"
             End If
 
             Return OpenDataTable(vSqlStr, "", True)
