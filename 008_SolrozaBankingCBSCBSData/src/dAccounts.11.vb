@@ -117,7 +117,7 @@ Partial Public Class dAccounts
                     Next
                     dtb.Rows.Add(dr)
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             'AcccountMaster
@@ -138,7 +138,7 @@ Partial Public Class dAccounts
                     Next
                     dtb.Rows.Add(dr)
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             JointNames = New dJointNames
@@ -170,7 +170,7 @@ Partial Public Class dAccounts
                         lAutoJA = lAutoJA + 1
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             'NomineeDetail
@@ -198,7 +198,7 @@ Partial Public Class dAccounts
                         lAutoNA = lAutoNA + 1
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             'Remarks
@@ -229,7 +229,7 @@ Partial Public Class dAccounts
                         dtb.Rows.Add(dr)
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             'iNTRATE mASTER
@@ -259,7 +259,7 @@ Partial Public Class dAccounts
                         lAutoInt = lAutoInt + 1
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             ' SIGNATORY
@@ -287,7 +287,7 @@ Partial Public Class dAccounts
                         lAutoSig = lAutoSig + 1
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
 
             ' Power Of Attorney
@@ -315,12 +315,15 @@ Partial Public Class dAccounts
                         lAUtoP = lAUtoP + 1
                     Next
                 Next
-                blnResult = UpdateDataTable(dtb, True, cn, tr)
+                blnResult = blnResult AndAlso UpdateDataTable(dtb, True, cn, tr)
             End If
+        Catch
+            blnResult = False
+            Throw
         Finally
             ' blnResult starts False, so when no update ran the transaction is rolled back.
-            ' Otherwise the value from the last UpdateDataTable call decides between commit and
-            ' rollback.
+            ' Otherwise the combined result of all UpdateDataTable calls decides between commit
+            ' and rollback.
             If blnResult Then
                 If Not tr Is Nothing Then tr.Commit()
             Else
