@@ -80,8 +80,8 @@ Partial Public Class dAccounts
                                 & "where code =" & intActype
                 End If
                 objTemp = ExecuteScalar(strSQL, True)
-                ' A Nothing result leaves the scheme nature as an empty string.
-                If IsNothing(objTemp) Then
+                ' A Nothing or null result leaves the scheme nature as an empty string.
+                If IsNothing(objTemp) OrElse IsDBNull(objTemp) Then
                     strSchemeNature = ""
                 Else
                     strSchemeNature = CStr(objTemp)
