@@ -209,7 +209,7 @@ Partial Public Class dAccounts
             ' When both dates fall in the same month, that month's table is read; otherwise
             ' MonthlyTrnView is read.
             If pCheckTrn Then
-                If Month(pStDate) = Month(pEndDate) Then
+                If Month(pStDate) = Month(pEndDate) AndAlso Year(pStDate) = Year(pEndDate) Then
                     trnTableName = GetTrnMonthTableName(pStDate, True)
                 Else
                     trnTableName = "MonthlyTrnView"
@@ -274,9 +274,9 @@ Partial Public Class dAccounts
                 sbQuery.Append(" and c.basetype in (" & CheckedLiteralList(pCustomerBasetype) & ")")
             End If
 
-            If pCustomertype.ToString().Trim() <> "" And pDoNotCalcForStaff = False Then
+            If pCustomertype.ToString().Trim() <> "" And pDoNotCalcForStaff = False And pCustomerBasetype.ToString().Trim() = "" Then
                 sbQuery.Append(" inner join Customer c on a.customernumber=c.code and c.customertype in (" & CheckedLiteralList(pCustomertype) & ")")
-            ElseIf pCustomertype.ToString().Trim() <> "" And pDoNotCalcForStaff = True Then
+            ElseIf pCustomertype.ToString().Trim() <> "" Then
                 sbQuery.Append(" and c.customertype in (" & CheckedLiteralList(pCustomertype) & ")")
             End If
 
