@@ -320,7 +320,7 @@ Partial Public Class dAccounts
                 sbQuery.Append("And a.actype=d.scheme and a.BranchCode=d.BranchCode" & _
                                " left outer join ITaxRatePattern i " & _
                                "on c.ITCode=i.ITAXno " & _
-                                "and i.EndingDate" & vbTab & " > " & "'" & dtEndDate.ToString(SQLDATEFORMAT(False)) & "'" & _
+                                "and i.EndingDate" & vbTab & " > " & "'" & dtEndDate.ToString(SQLDATEFORMAT(False), usCulture) & "'" & _
                                " where  A.status <> 9 And D.status<>9 ")
 
                 sbQuery.Append("and a.actype between " & plngAcType & " and " & plngToAcType)
@@ -338,10 +338,10 @@ Partial Public Class dAccounts
                 ' Deposits are listed only when provisioned before dtEndDate and opened before it.
                 ' Those whose provision date equals a due date that is already the maturity date
                 ' are skipped.
-                sbQuery.Append(" and ProvisionDate <'" & dtEndDate.ToString(SQLDATEFORMAT(False)) & "'" & _
+                sbQuery.Append(" and ProvisionDate <'" & dtEndDate.ToString(SQLDATEFORMAT(False), usCulture) & "'" & _
                                " and ProvisionDate is not null and " & _
                                " not ((provisiondate = ProvisionDueDate)")
-                sbQuery.Append(" and (ProvisiondueDate = MaturityDate )) and ProvisionDate is not null and depositdate < '" & dtEndDate.ToString(SQLDATEFORMAT(False)) & "'")
+                sbQuery.Append(" and (ProvisiondueDate = MaturityDate )) and ProvisionDate is not null and depositdate < '" & dtEndDate.ToString(SQLDATEFORMAT(False), usCulture) & "'")
 
                 If Not pFDIntFreq.Trim = "9" AndAlso Not pFDIntFreq.Trim = "" Then
                     sbQuery.Append(" and d.interestfrequency in (" & BuildInList(pFDIntFreq) & ")")
