@@ -355,6 +355,8 @@ Partial Public Class dAccounts
             If pCloseInd = 0 Then
                 SQLString.Append(" and a.status<>9")
             End If
+            ' Branch code 9999 means every branch, so no branch filter is added.
+            If pBranchCode <> 9999 Then SQLString.Append(" and a.branchcode=" & pBranchCode)
             If (mIsByFreq) Then
                 ' Limits the list to accounts queued in TodayStmtPrnAcs with status 0, and drops
                 ' any with an IOReturn row whose status is not 9. A null status in IOReturn
