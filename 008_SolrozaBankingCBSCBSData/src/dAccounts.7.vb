@@ -188,7 +188,7 @@ Partial Public Class dAccounts
                 Else
                     mstrSQL.Append("select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," & mBalField1 & ",a.currencycode, " & _
                                 "TodayInd = isnull((select count(*) from " & mTrnMiniCode & " d where d.branchcode=" & pOrderSel & mTrnDateCondition & " and d.acno=a.acno and d.authorised=1 and d.status=0 and (d.type<27 or d.type is null)),0), " & _
-                                " PreviousInd = isnull((select count(*) from " & mTrnMiniCode & " d where d.branchcode=" & pOrderSel & mTrnDateCondition & " and d.acno=a.acno and d.authorised=1 and d.status=0 and (d.type<27 or d.type is null)),0) into " & Target & " " & _
+                                " PreviousInd = isnull((select count(*) from " & mSourceTableName & " d where d.branchcode=" & pOrderSel & mTrnDateCondition1 & " and d.acno=a.acno and d.authorised=1 and d.status=0 and (d.type<27 or d.type is null)),0) into " & Target & " " & _
                                 " from accounttype at,accounts a,BranchMaster b,BranchGLPL ab where at.basetype=1 and a.acno=ab.acno and b.code=ab.branchcode and at.code=a.actype " & mFilterCondition & mAcTypeCondition & _
                                 " and at.currencycode=a.currencycode and (a.authorised=0 or a.authorised is null) and a.status<>9" & mCurrencyCondition & " and a.acno not in (select acno from accountstmtview) " & _
                                 "order by b.code,at.code,a.acno")
