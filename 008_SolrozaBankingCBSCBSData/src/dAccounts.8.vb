@@ -160,7 +160,7 @@ Partial Public Class dAccounts
                        & " as select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," _
                        & strNetBalQry & ",a.currencycode, case when ac.acno is not null then 1 else 0 end TodayInd " _
                        & " from accounttype at,accounts a,BranchMaster b,AccountMaster ab," & tmpBckDated & " ac " _
-                       & " where at.basetype not in (1,12) and a.acno*=ac.acno and a.acno=ab.acno and b.code=a.branchcode and at.code=a.actype " _
+                       & " where at.basetype not in (1,12) and a.acno=ac.acno(+) and a.acno=ab.acno and b.code=a.branchcode and at.code=a.actype " _
                        & strCondition + strNetBalQryCondn _
                        & " and UPPER(at.currencycode)=UPPER(a.currencycode) and (a.authorised=0 or a.authorised is null) and (a.status<>9 or (a.status=9 and a.closingdate>='" _
                        & GetDateStringForSQL(pTrnDate, False) & "')) " _
@@ -234,7 +234,7 @@ Partial Public Class dAccounts
                 If DBType = DataBaseTypeEnum.ORACLE Then
                     strBuilder.Append("create table " & strPrevTransView & " as select b.code as bcode,b.name as bname,at.code,at.alphacode,a.acno,a.name," _
                         & strNetBalQrygl & ",a.currencycode, case when ac.acno is not null then 1 else 0 end TodayInd " _
-                        & " from accounttype at,accounts a,BranchMaster b,BranchGLPL ab," & tmpBckDated & " ac where at.basetype=1 and a.acno+=ac.acno and a.acno=ab.acno and b.code=ab.branchcode and at.code=a.actype " _
+                        & " from accounttype at,accounts a,BranchMaster b,BranchGLPL ab," & tmpBckDated & " ac where at.basetype=1 and a.acno=ac.acno(+) and a.acno=ab.acno and b.code=ab.branchcode and at.code=a.actype " _
                         & strCondition + strNetBalQryCondn _
                         & " and UPPER(at.currencycode)=UPPER(a.currencycode) and (a.authorised=0 or a.authorised is null) and a.status<>9" _
                         & strDate _
