@@ -190,7 +190,7 @@ Partial Public Class dAccounts
         Dim strSQL As New System.Text.StringBuilder
 
         Try
-            strSQL.Append("select a.acno,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code  ")
+            strSQL.Append("select a.acno,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code where 1=1 ")
             If Trim(pCurrencyCode) <> "" Then
                 strSQL.Append(" and UPPER(a.currencycode)='" & pCurrencyCode.ToUpper.Replace("'", "''") & "'")
             End If
@@ -227,10 +227,10 @@ Partial Public Class dAccounts
             ' empty branch.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 strSQL.Append(
-                    "select a.acno,cast(a.acno  as varchar(200))  ||  ' ---   ' ||  cast(nvl(g.operatedbybranchcode,9999) as varchar(200)) as acno1,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code  ")
+                    "select a.acno,cast(a.acno  as varchar(200))  ||  ' ---   ' ||  cast(nvl(g.operatedbybranchcode,9999) as varchar(200)) as acno1,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code where 1=1 ")
             Else
                 strSQL.Append(
-                    "select a.acno,cast(a.acno  as nvarchar(100))  +  ' ---   ' +  cast(case isnull(g.operatedbybranchcode,0) when '0' then '9999' when '' then '9999' else   g.operatedbybranchcode end as nvarchar(100))  as acno1,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code  ")
+                    "select a.acno,cast(a.acno  as nvarchar(100))  +  ' ---   ' +  cast(case isnull(g.operatedbybranchcode,0) when '0' then '9999' when '' then '9999' else   g.operatedbybranchcode end as nvarchar(100))  as acno1,a.name,g.operatedbybranchcode,b.name as operatedbrname  from accounts a inner join glpl g on a.acno=g.acno left outer join branchmaster b on g.operatedbybranchcode=b.code where 1=1 ")
 
             End If
             If pInd = 1 Or pInd = 3 Then
@@ -403,8 +403,8 @@ Partial Public Class dAccounts
     End Function
     ''' <summary>
     ''' Returns the customer's highest account number for this type and branch when one exists.
-    ''' Otherwise it builds a new number from the branch, the type and the employee id or a 001
-    ''' serial.
+    ''' Otherwise it builds a new number from the branch, the type and the employee id, or the
+    ''' next number after the branch's highest of this type, or a 001 serial.
     ''' </summary>
     Public Function GetLastAcNoForCustNoAndAcType(ByVal pAcType As Integer, ByVal pCustNo As Integer, ByVal pBranchCode As Integer, Optional ByVal pEmpId As Short = 0) As Long
         Dim objValue As Object
@@ -439,7 +439,6 @@ Partial Public Class dAccounts
                         ' For branch 12 and type 5 this gives 12005001.
                         lngNewAcNo = pBranchCode & pAcType.ToString("000") & "001"
                     End If
-                    lngNewAcNo = pBranchCode & pAcType.ToString("000") & "001"
                 End If
                 ' Three zeros are added to the end, so 12005007 becomes 12005007000. This suffix
                 ' is added on both new-number paths.
@@ -454,6 +453,7 @@ Partial Public Class dAccounts
         Try
             ' New rows are stored with status 0.
             ExecuteQuery("insert into AccountOpenFromMobile (AcNo,Status) values(" & pAcNo & ",0)", True, 180)
+            AddToAcOpenFromMobileApp = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AddToAcOpenFromMobileApp", gModuleName, True)
         End Try
