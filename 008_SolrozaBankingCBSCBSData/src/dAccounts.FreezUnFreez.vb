@@ -95,7 +95,7 @@ Public Class dAccountFreez : Inherits DataCommon
                     Case DataBaseTypeEnum.Oracle
                         ' A freeze adds pFreezAmt to FreezingAmount, treating null as 0; an
                         ' unfreeze subtracts it.
-                        sBegin = "Begin Update AccountCodes set FreezingInd=" & pFreezInd & " where acno=" & pAcNo & ";" & "Update AccountMaster set FreezingAmount=" & IIf(pForUnFreeze, "FreezingAmount - ", "nvl(FreezingAmount,0) + ") & pFreezAmt & " where acno=" & pAcNo & ";"
+                        sBegin = "Begin Update AccountCodes set FreezingInd=" & pFreezInd & " where acno=" & pAcNo & ";" & "Update AccountMaster set FreezingAmount=" & IIf(pForUnFreeze, "FreezingAmount - ", "nvl(FreezingAmount,0) + ") & pFreezAmt.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & pAcNo & ";"
                         ' A card request changes the indicator and amount but leaves
                         ' Accounts.status as it is.
                         If Not pIsForCardReq Then
@@ -111,7 +111,7 @@ Public Class dAccountFreez : Inherits DataCommon
                         sBegin = sBegin & "end; "
                     Case DataBaseTypeEnum.SqlServer
                         sBegin = "Update AccountCodes set FreezingInd=" & pFreezInd & " where acno=" & pAcNo & ";"
-                        sBegin = sBegin & "Update AccountMaster set FreezingAmount=" & IIf(pForUnFreeze, "FreezingAmount - ", GetIsNullForSQL() & "(FreezingAmount,0) + ") & pFreezAmt & " where acno=" & pAcNo & ";"
+                        sBegin = sBegin & "Update AccountMaster set FreezingAmount=" & IIf(pForUnFreeze, "FreezingAmount - ", GetIsNullForSQL() & "(FreezingAmount,0) + ") & pFreezAmt.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & pAcNo & ";"
                         If Not pIsForCardReq Then
                             If pForUnFreeze Then
                                 sBegin = sBegin & "Update Accounts set status=" & IIf(pForUnFreeze, AccountStatusEnum.Active, AccountStatusEnum.Frozen) & " where acno=" & pAcNo & " And Acno not in (select distinct Acno from accountfreez where status = 0 and unfreezdate is null) ;"
