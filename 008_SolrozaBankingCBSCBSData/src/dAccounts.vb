@@ -292,8 +292,8 @@ Partial Public Class dAccounts
             If branchCode > 0 Then
                 strSQL.Append(" and ad.branchcode=" & branchCode)
             End If
-            ' A Nothing or empty status array adds no status filter. With TDBASETYPE set, the list
-            ' is applied to dm.status rather than the account status.
+            ' A Nothing or empty status array adds no status filter. With TDBASETYPE set and
+            ' blnTDCombine not set, the list is applied to dm.status rather than the account status.
             If AccountStatus IsNot Nothing AndAlso AccountStatus.Length > 0 Then
                 ReDim strStatus(AccountStatus.GetUpperBound(0))
                 For i = 0 To AccountStatus.GetUpperBound(0)
@@ -301,6 +301,8 @@ Partial Public Class dAccounts
                 Next
                 If Not TDBASETYPE Then
                     strSQL.Append(" and status in(" & String.Join(",", strStatus) & ")")
+                ElseIf blnTDCombine Then
+                    strSQL.Append(" and ad.status in(" & String.Join(",", strStatus) & ")")
                 Else
 
                     strSQL.Append(" and dm.status in(" & String.Join(",", strStatus) & ")")
