@@ -166,7 +166,7 @@ Partial Public Class dAccountsTrn
                 ' The branch's LastTrnDate is preferred. The latest archived posting date is the
                 ' fallback.
                 If IsDBNull(DayCloseDate) OrElse IsDateNull(DayCloseDate) Then
-                    DayCloseDate = CType(ExecuteScalar("Select Max(trndate) from monthlytransactions", True), Date)
+                    DayCloseDate = GetDateFromDB(ExecuteScalar("Select Max(trndate) from monthlytransactions", True))
                 End If
                 ' With no closed day at all, the range is the working date, no rows are read and
                 ' only the opening balance is worked out.
@@ -470,16 +470,16 @@ Partial Public Class dAccountsTrn
                 Select Case BankNature
                     Case 11, 14, 19
                         If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                            strSql2.Append(",nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime ")
+                            If BankNature = 14 Then strSql2.Append(",nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime ")
                         Else
-                            strSql2.Append(",isnull(d.authorisationtime,isnull(d.entrytime,d.trndate)) as AuthoTime ")
+                            If BankNature <> 14 Then strSql2.Append(",isnull(d.authorisationtime,isnull(d.entrytime,d.trndate)) as AuthoTime ")
                         End If
                 End Select
                 ' The inner query groups by BatchAuto, account and date. ClgBal is therefore the
                 ' batch total and DailyAuto is the largest daily auto in the batch. The outer join
                 ' takes every other column, crdr and runtimebalance included, from that one daily
                 ' row.
-                strSql2.Append(" from (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto,Sum(c.Amount) as ClgBal from clearingslipbooking c,Dailytransactions d where  c.acno=d.acno and c.Dailytrndate = d.Trndate And c.dailyauto = d.auto and c.branchcode=d.branchcode  group by c.BatchAuto,c.Acno,c.Dailytrndate) cs," _
+                strSql2.Append(" from (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto,Sum(c.Amount) as ClgBal from clearingslipbooking c,Dailytransactions d where  c.acno=d.acno and c.Dailytrndate = d.Trndate And c.dailyauto = d.auto and c.branchcode=d.branchcode and d.authorised=1 and " & GetIsNullForSQL() & "(d.status,0)=0 " & strSqlTrDateCond & " group by c.BatchAuto,c.Acno,c.Dailytrndate) cs," _
                               & "  Dailytransactions d,accounts a  where d.acno = a.acno and  cs.acno=d.acno and cs.Dailytrndate = d.Trndate And cs.dailyauto = d.auto  and d.acno=" & dblAcNo)
                 If depositNo > 0 Then strSql2.Append(" and d.depositnumber=" & depositNo & " ")
                 If dblAcNo > 9999001000000.0 AndAlso iBranchId <> 9999 Then
@@ -497,12 +497,12 @@ Partial Public Class dAccountsTrn
                 Select Case BankNature
                     Case 11, 14, 19
                         If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                            strsql3.Append(",nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime ")
+                            If BankNature = 14 Then strsql3.Append(",nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime ")
                         Else
-                            strsql3.Append(",isnull(m.authorisationtime,isnull(m.entrytime,m.trndate)) as AuthoTime ")
+                            If BankNature <> 14 Then strsql3.Append(",isnull(m.authorisationtime,isnull(m.entrytime,m.trndate)) as AuthoTime ")
                         End If
                 End Select
-                strsql3.Append(" from (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto,Sum(c.Amount) as ClgBal from clearingslipbooking c," & strTempMonthlyTransactions & " m where  c.acno=m.acno and c.Dailytrndate = m.Trndate And c.dailyauto = m.auto and c.branchcode=m.branchcode  group by c.BatchAuto,c.Acno,c.Dailytrndate) cs,  " _
+                strsql3.Append(" from (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto,Sum(c.Amount) as ClgBal from clearingslipbooking c," & strTempMonthlyTransactions & " m where  c.acno=m.acno and c.Dailytrndate = m.Trndate And c.dailyauto = m.auto and c.branchcode=m.branchcode and m.authorised=1 and " & GetIsNullForSQL() & "(m.status,0)=0 " & strSqlDateCond & " group by c.BatchAuto,c.Acno,c.Dailytrndate) cs,  " _
                 & strTempMonthlyTransactions & " m,accounts a  where m.acno = a.acno and  cs.acno=m.acno and cs.Dailytrndate = m.Trndate And cs.dailyauto = m.auto  and m.acno=" & dblAcNo)
                 If depositNo > 0 Then strsql3.Append(" and m.depositnumber=" & depositNo & " ")
                 If dblAcNo > 9999001000000.0 AndAlso iBranchId <> 9999 Then
