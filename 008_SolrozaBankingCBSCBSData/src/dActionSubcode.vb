@@ -98,6 +98,7 @@ Public Class dActionSubcode
             dt = OpenDataTable(sQuery, TableName, True)
             ' Only the first column of the first row is read, and Val turns the result into a
             ' Double before CInt converts it.
+            If IsDBNull(dt.Rows(0).Item(0)) Then Return 1
             Return CInt(Val(dt.Rows(0).Item(0)))
 
         Catch ex As Exception
