@@ -100,7 +100,7 @@ Public Class dAlerts
 
     ''' <summary>
     ''' Same numbering and suffix as InsertUpdateRecord, saved on the caller's connection and
-    ''' transaction, but EntryDate is left as supplied. The next number is read without the passed
+    ''' transaction, but EntryDate is left as supplied. The next number is read on the passed
     ''' connection and transaction.
     ''' </summary>
     Public Function InsertUpdateRecordBYSS(ByRef dt As DataTable, ByVal pConnObj As DbConnection, ByVal pTransObj As DbTransaction) As Boolean
@@ -113,7 +113,7 @@ Public Class dAlerts
             Else
                 CustMobileNumber = ""
             End If
-            iAuto = GetNextAutoNo(TableName)
+            iAuto = GetNextAutoNobySS(TableName, "Auto", pConnObj, pTransObj)
             Dim dr As DataRow
             For Each dr In dt.Rows
                 If dr.RowState = DataRowState.Added Then
