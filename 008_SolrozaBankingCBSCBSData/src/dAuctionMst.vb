@@ -359,9 +359,9 @@ Public Class dAuctionMst
                             "BranchCode,AuctionDate,AuctionNumber,LicenseNumber,BidFormNumber,SelectedAmount1 AS Amount,Rate1 AS Rate "
             SQL = SQL & " FROM TrnAuctionEntry" & _
                   " WHERE AuctionNumber=" & AuctionNumber & " AND " & GetIsNullForSQL() & "(Selected1,0)=1 AND " & GetIsNullForSQL() & "(Status,0)=0 AND " & GetIsNullForSQL() & "(Authorised,0)=1  "
-            ' UNION drops identical rows. An entry whose two selected bids have the same amount,
-            ' rate and other copied fields yields only one row.
-            SQL = SQL & " UNION "
+            ' UNION ALL keeps identical rows. An entry whose two selected bids have the same amount,
+            ' rate and other copied fields yields two rows.
+            SQL = SQL & " UNION ALL "
             SQL = SQL & " SELECT " & _
                             "BranchCode,AuctionDate,AuctionNumber,LicenseNumber,BidFormNumber,SelectedAmount2 AS Amount,Rate2 AS Rate  "
             SQL = SQL & " FROM TrnAuctionEntry" & _
