@@ -28,8 +28,8 @@ Partial Public Class clsSociety
                    & " Max(Renewaldate) from limitaccount " _
                    & " where " & GetIsNullForSQL() & "(status,0)<>9 and acno=a.acno) end,  " _
                    & "first=case when b.basetype=5 then " _
-                   & " case when abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(mm,( C.Paidinstalment),c.firstinstdate))) <= " & CStr(mSlab(1)) _
-                   & " and abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(mm,( C.Paidinstalment),c.firstinstdate)))<>0" _
+                   & " case when abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate))) <= " & CStr(mSlab(1)) _
+                   & " and abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate)))<>0" _
                    & "  then ((dueprinciple + " _
                    & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end " _
                    & "else  " & GetIsNullForSQL() & "((select (sum(clearbalance)) " _
