@@ -34,12 +34,12 @@ Partial Public Class clsReport4
             If oReport.GetReport(10236, VSTLEnums.RptFileTypeEnum.Crystal, True) Then
 
                 ' Table choice: both dates equal to the working date read DailyTransactions. Same
-                ' month number with neither date on the working date reads the month table for the
+                ' month and year with neither date on the working date reads the month table for the
                 ' start date, e.g. the 3rd to the 20th with a working date of the 25th. Any other
                 ' range reads monthlytrnview.
                 If mvarStDate = mworkingdate And mvarEnDate = mworkingdate Then
                     tbl = "DailyTransactions"
-                ElseIf Month(mvarStDate) = Month(mvarEnDate) And mvarStDate <> mworkingdate And mvarEnDate <> mworkingdate Then
+                ElseIf Month(mvarStDate) = Month(mvarEnDate) And Year(mvarStDate) = Year(mvarEnDate) And mvarStDate <> mworkingdate And mvarEnDate <> mworkingdate Then
                     tbl = GetTrnMonthTableName(mvarStDate, True)
                 Else
                     tbl = "monthlytrnview"
