@@ -276,7 +276,7 @@ Partial Public Class ClsReport2
                 If mWorkingDate = mvarStDate And mvarStDate = mvarEnDate Then
                     mTransTableName = "Dailytransactions"
                 Else
-                    If mvarStDate.Month = mvarEnDate.Month Then
+                    If mvarStDate.Month = mvarEnDate.Month And mvarStDate.Year = mvarEnDate.Year Then
                         mTransTableName = GetTrnMonthTableName(mvarEnDate, True)
                     Else
                         mTransTableName = "Monthlytransactions"
