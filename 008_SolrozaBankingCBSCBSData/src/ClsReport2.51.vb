@@ -201,7 +201,7 @@ Partial Public Class ClsReport2
             ' and that branch also unions in DailyTransactions.
             If (mvarStDate = mworkingdate) And (mvarEnDate = mworkingdate) Then
                 mTrnTable = "DailyTransactions"
-            ElseIf ((Month(mvarStDate) = Month(mvarEnDate)) And (mvarStDate <> mworkingdate) And (mvarEnDate <> mworkingdate)) Then
+            ElseIf ((Month(mvarStDate) = Month(mvarEnDate)) And (Year(mvarStDate) = Year(mvarEnDate)) And (mvarStDate <> mworkingdate) And (mvarEnDate <> mworkingdate)) Then
                 mTrnTable = GetTrnMonthTableName(mvarStDate, True)
             Else
                 mTrnTable = "MonthlyTransactions"
