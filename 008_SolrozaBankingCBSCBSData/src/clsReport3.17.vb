@@ -121,14 +121,12 @@ Partial Public Class clsReport3
                     If ((mDetail = True) Or (mSummry = 1)) Then
                         ' Both dates on the working date read Dailytransactions. Both dates in the
                         ' same month read that month's table from GetTrnMonthTableName. Any other
-                        ' range reads MonthlyTransactions. The third test is always true once the
-                        ' two months differ, because two different months cannot both equal the
-                        ' working month.
+                        ' range reads MonthlyTransactions.
                         If mOpeningdate = mworkingdate And mClosingDate = mworkingdate Then
                             mTrnTableName = "Dailytransactions"
-                        ElseIf Month(mOpeningdate) = Month(mClosingDate) Then
+                        ElseIf Month(mOpeningdate) = Month(mClosingDate) And Year(mOpeningdate) = Year(mClosingDate) Then
                             mTrnTableName = GetTrnMonthTableName(mOpeningdate, True)
-                        ElseIf Month(mOpeningdate) <> Month(mworkingdate) Or Month(mClosingDate) <> Month(mworkingdate) Then
+                        Else
                             mTrnTableName = "MonthlyTransactions"
                         End If
 
@@ -373,9 +371,9 @@ Partial Public Class clsReport3
                         ' same set of entries for a given range.
                         If mOpeningdate = mworkingdate And mClosingDate = mworkingdate Then
                             mTrnTableName = "Dailytransactions"
-                        ElseIf Month(mOpeningdate) = Month(mClosingDate) Then
+                        ElseIf Month(mOpeningdate) = Month(mClosingDate) And Year(mOpeningdate) = Year(mClosingDate) Then
                             mTrnTableName = GetTrnMonthTableName(mOpeningdate, True)
-                        ElseIf Month(mOpeningdate) <> Month(mworkingdate) Or Month(mClosingDate) <> Month(mworkingdate) Then
+                        Else
                             mTrnTableName = "MonthlyTransactions"
 
                         End If
