@@ -34,9 +34,9 @@ Partial Public Class clsReport3
                 If mOpeningdate = mworkingdate And mClosingDate = mworkingdate Then
                     trnTable = "Dailytransactions"
 
-                ElseIf (Month(mOpeningdate) = Month(mClosingDate)) Then
+                ElseIf (Month(mOpeningdate) = Month(mClosingDate)) And (Year(mOpeningdate) = Year(mClosingDate)) Then
                     trnTable = GetTrnMonthTableName(mOpeningdate, True)
-                ElseIf ((Month(mOpeningdate) <> Month(mworkingdate)) Or (Month(mClosingDate) <> Month(mworkingdate))) Then
+                Else
                     trnTable = "MonthlyTransactions"
                 End If
 
