@@ -64,7 +64,7 @@ Partial Public Class dALM
                 End Select
             End If
 
-            If WorkingDate <> trnDate Then
+            If Not IsNothing(trnDate) AndAlso WorkingDate <> trnDate Then
                 intFlag = 1
                 strDate = GetDateStringForSQL(CDate(trnDate), False)
             End If
