@@ -46,6 +46,11 @@ Partial Public Class dALM
                         Case 0
                             RowCondition(I) = " InterestRate < " & SqlNumber(ArrRow(I))
                             RowHead(I) = "(" & I & ") Upto " & ArrRow(I)
+                            If Val(ArrRow(I + 1)) = 0 Then
+                                RowCondition(I + 1) = " InterestRate >= " & SqlNumber(ArrRow(I))
+                                RowHead(I + 1) = "(" & I + 1 & ") More than " & ArrRow(I)
+                                I = I + 1
+                            End If
                         Case 1 To 10
                             RowCondition(I) = " InterestRate >= " & SqlNumber(ArrRow(I - 1))
                             RowHead(I) = ArrRow(I - 1)
@@ -104,6 +109,15 @@ Partial Public Class dALM
                             ' The suffix "D" marks a day limit and "M" a month limit. For
                             ' example, 15 days gives "Upto 15D", with the condition "<= 15".
                             ColHead(I) = "Upto " & ArrCol(I) & IIf(ArrPeriod(I) = 0, "D", "M")
+                            If Val(ArrCol(I + 1)) = 0 Then
+                                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
+                                    ColCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) > " & PeriodDays(I)
+                                Else
+                                    ColCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) > " & PeriodDays(I)
+                                End If
+                                ColHead(I + 1) = "More than " & ArrCol(I) & IIf(ArrPeriod(I) = 0, "D", "M")
+                                I = I + 1
+                            End If
                         Case 1 To 10
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                                 ColCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) > " & PeriodDays(I - 1)
