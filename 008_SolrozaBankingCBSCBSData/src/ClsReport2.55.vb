@@ -31,7 +31,7 @@ Partial Public Class ClsReport2
                 arrMonth(i) = varRowHeadItem(0)
                 arrRowHead(i) = varRowHeadItem(1)
             Next
-            For i = UBound(varRowHeadcoll) - 1 To 12
+            For i = UBound(varRowHeadcoll) To 12
                 arrMonth(i) = 0
                 arrRowHead(i) = 0
             Next
