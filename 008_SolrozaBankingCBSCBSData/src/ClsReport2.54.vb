@@ -47,6 +47,17 @@ Partial Public Class ClsReport2
                                                 & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30) & " and  DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) > 0 "
                             End If
                             RowHead(I) = "Upto  " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
+                            If Val(ArrRow(I + 1)) = 0 Then
+                                If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
+                                    RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
+                                                      & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
+                                Else
+                                    RowCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) >= " _
+                                                      & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
+                                End If
+                                RowHead(I + 1) = "More than " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
+                                I = I + 1
+                            End If
                         Case 1 To 10
                             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                                 RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) > " _
