@@ -102,7 +102,7 @@ Partial Public Class dALM
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                                 ' The date is put into the SQL as a literal in
                                 ' SQLDATEFORMAT(False) form.
-                                ColCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) <= " & PeriodDays(I)
+                                ColCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) <= " & PeriodDays(I)
                             Else
                                 ColCondition(I) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) <= " & PeriodDays(I)
                             End If
@@ -120,14 +120,14 @@ Partial Public Class dALM
                             End If
                         Case 1 To 10
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                ColCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) > " & PeriodDays(I - 1)
+                                ColCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) > " & PeriodDays(I - 1)
                             Else
                                 ColCondition(I) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) > " & PeriodDays(I - 1)
                             End If
                             ColHead(I) = ArrCol(I - 1) & IIf(ArrPeriod(I - 1) = 0, "D", "M")
                             If Val(ArrCol(I)) <> 0 Then
                                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                    ColCondition(I) = ColCondition(I) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) <= " & PeriodDays(I)
+                                    ColCondition(I) = ColCondition(I) & " and (MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) <= " & PeriodDays(I)
                                 Else
                                     ColCondition(I) = ColCondition(I) & " and DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) <= " & PeriodDays(I)
                                 End If
@@ -135,7 +135,7 @@ Partial Public Class dALM
                             End If
                             If Val(ArrCol(I + 1)) = 0 Then
                                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                    ColCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) > " & PeriodDays(I)
+                                    ColCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) > " & PeriodDays(I)
                                 Else
                                     ColCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) > " & PeriodDays(I)
                                 End If
@@ -144,14 +144,14 @@ Partial Public Class dALM
                             End If
                         Case 11
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                ColCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & PeriodDays(I - 1) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & PeriodDays(I)
+                                ColCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & PeriodDays(I - 1) & " and (MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) < " & PeriodDays(I)
                             Else
                                 ColCondition(I) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & PeriodDays(I - 1) & " and DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & PeriodDays(I)
                             End If
                             ColHead(I) = ArrCol(I - 1) & IIf(ArrPeriod(I - 1) = 0, "D", "M") & " To " & ArrCol(I) & IIf(ArrPeriod(I) = 0, "D", "M")
 
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                ColCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & PeriodDays(I)
+                                ColCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & PeriodDays(I)
                             Else
                                 ColCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & PeriodDays(I)
                             End If
