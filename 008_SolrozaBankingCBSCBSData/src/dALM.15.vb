@@ -201,6 +201,7 @@ Partial Public Class dALM
                     End If
 
                     mSelSQL = ReplaceIsNull(mSelSQL)
+                    odtlm = New DataTable
                     odtlm = OpenDataTable(mSelSQL, odtlm, TableName, True)
                     If odtlm.Rows.Count > 0 Then
                         For Each odrALM In odtlm.Rows
