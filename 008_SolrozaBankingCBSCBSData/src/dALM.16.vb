@@ -94,6 +94,7 @@ Partial Public Class dALM
                     " Where b.purchaseglac = c.acno  and a.type=b.code and a.isreceived =0 and a.isrealised = 0 and a.ispurchased <> 0 and a.isdiscounted <> 0 " & _
                     " and c.trndate = '" & CDate(varALMRepDate).ToString(SQLDATEFORMAT(False)) & "' " & acnostr & " order by duedate "
                 End If
+                lDT = New DataTable
                 lDT = OpenDataTable(strSQL, lDT, TableName, True)
                 If lDT.Rows.Count > 0 Then
                     For Each lDRdue As DataRow In lDT.Rows
@@ -139,7 +140,7 @@ Partial Public Class dALM
                                 varLessThan14 = varLessThan14 + IIf(lDRdue.Item("Amount") = 0, 0, Abs(lDRdue.Item("Amount")) / 100000)
                             End If
                         End With
-                        lDT.Rows.Add(lDRdue)
+                        If lDRdue.RowState = DataRowState.Detached Then lDT.Rows.Add(lDRdue)
                     Next
                 End If
 
@@ -187,7 +188,7 @@ Partial Public Class dALM
                 strSQL = dbHelper.GetSelectQuery("almreport") & _
                     " where almrepno =" & ALMRepNo
                 ' The report rows for this ALMRepNo are loaded again for every mapped line.
-                lRepDT = OpenDataTable(strSQL, TableName, True)
+                lRepDT = OpenDataTable(strSQL, "almreport", True)
 
                 Dim newRow As DataRow = lRepDT.NewRow
                 newRow.Item("ALMNo") = CInt(lDR.Item("ALMNo"))
@@ -204,12 +205,13 @@ Partial Public Class dALM
                 newRow.Item("b3_4") = varLessThan1460
                 newRow.Item("b4_5") = varLessThan1825
                 newRow.Item("b5above") = varAbove1825
+                lRepDT.Rows.Add(newRow)
                 ' The loop stops at the first line whose save fails. Later lines get no row and
                 ' the function returns False.
                 If Not UpdateDataTable(lRepDT, True) Then
                     GoTo CleanUp
                 End If
-                lTransDS.Rows.Add(lDR)
+                If lDR.RowState = DataRowState.Detached Then lTransDS.Rows.Add(lDR)
             Next
 
             getBillsRec = True
