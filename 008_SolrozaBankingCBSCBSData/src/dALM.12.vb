@@ -301,6 +301,9 @@ Partial Public Class dALM
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = workingdate
                 ' With userid "U1" and terminal 3 this reads "User ID : U1/3".
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = "User ID : " & userid & "/" & terminalid
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             GetALMReport = Rpt.m_Report
