@@ -500,6 +500,9 @@ Partial Public Class dALM
                             CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text16"), TextObject).Text = "Bills Purchase/Discount : Rate/Period wise break-up on Due Date on " & WorkingDate
 
                         End With
+                    Else
+                        blndata = False
+                        GetBillsALM = Nothing : Exit Function
                     End If
                     blndata = True
                     GetBillsALM = calLReport.m_Report
