@@ -461,6 +461,25 @@ Public Class ReturnsJobTests
         Assert.Equal(0D, CDec(rows(0)("B31_60")))
     End Sub
 
+    <Fact>
+    Public Sub AnALMReportWritesALineForEachDepositMapping()
+        Client.Run(AddressOf AlmLinesScenario)
+    End Sub
+
+    ' Two deposit lines of one ALM report: each mapping row gives its own line.
+    Private Shared Sub AlmLinesScenario()
+        Dim alm As New bALM With {.ALMRepName = "J34 ALM LINES", .ALMRepTitle = "MATURITY PROFILE"}
+        Assert.True(alm.GetDataUpdateALMRepMast(EnumClass.DataUpdateEnum.Insert))
+        Dim repNo As Integer = alm.GetALMRepMasterList().Rows.Cast(Of DataRow).Max(Function(r) CInt(r("ALMRepNo")))
+        Assert.True(New bALM().GetALMMapingInsertUpdate(1, repNo, 1, 0, "TERM DEPOSITS", 3, "", 6, ""))
+        Assert.True(New bALM().GetALMMapingInsertUpdate(1, repNo, 2, 0, "RECURRING DEPOSITS", 3, "", 6, ""))
+
+        Dim has As Boolean
+        Dim doc = New bALM().GetALMReport(has, WorkingDate, repNo, 0, "", "", "", "", "", "", "BANK", "HO", "CITY", WorkingDate, "admin", 3)
+        Assert.True(has)
+        Assert.Equal({"TERM DEPOSITS", "RECURRING DEPOSITS"}, DirectCast(doc.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Description"))).ToArray())
+    End Sub
+
     Private Const AlmHead As Double = 9999001003401
     Private Const AlmFunding As Double = 9999001003402
 
