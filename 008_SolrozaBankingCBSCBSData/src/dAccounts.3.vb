@@ -55,7 +55,7 @@ Partial Public Class dAccounts
                 ' The left join keeps customers with no rate pattern, and their rate and limit
                 ' come back as 0. Only patterns ending after dtEndDate qualify, and an account
                 ' repeats once per qualifying pattern.
-                sbQuery.Append("And a.actype=d.scheme and a.BranchCode=d.BranchCode left outer join ITaxRatePattern i on c.ITCode=i.ITAXno and i.EndingDate	 > '" & dtEndDate.ToString(SQLDATEFORMAT()) & "' where  A.status <> 9 And D.status<>9 ")
+                sbQuery.Append("And a.actype=d.scheme and a.BranchCode=d.BranchCode left outer join ITaxRatePattern i on c.ITCode=i.ITAXno and i.EndingDate	 > '" & dtEndDate.ToString(SQLDATEFORMAT(), usCulture) & "' where  A.status <> 9 And D.status<>9 ")
                 sbQuery.Append("and a.actype between " & plngAcType & " and " & plngToAcType)
                 sbQuery.Append(" and a.branchcode between " & plngFrBranch & " and " & plngToBranch)
 
@@ -68,7 +68,7 @@ Partial Public Class dAccounts
                 ' callers must pass a currency code for this branch to return rows.
                 sbQuery.Append(" and UPPER(a.currencycode)=" & "'" & pCurrencyCode.ToUpper().Replace("'", "''") & "'")
                 ' Only deposits whose provision date is on or before dtEndDate are included.
-                sbQuery.Append(" and ProvisionDate <= '" & dtEndDate.ToString(SQLDATEFORMAT()) & "'")
+                sbQuery.Append(" and ProvisionDate <= '" & dtEndDate.ToString(SQLDATEFORMAT(), usCulture) & "'")
                 ' Skips deposits whose provision date, provision due date and maturity date are
                 ' all equal.
                 sbQuery.Append(" and ProvisionDate is not null and  not ((provisiondate = ProvisionDueDate) and (ProvisiondueDate = MaturityDate ))")
