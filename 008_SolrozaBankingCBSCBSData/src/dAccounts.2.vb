@@ -65,9 +65,9 @@ Partial Public Class dAccounts
                 sbQuery.Append(" and a.acno = " & pAcno)
             End If
             If pCheckTrn Then
-                ' Only the month numbers are compared. When they match, the month table for
+                ' When both dates fall in the same month of the same year, the month table for
                 ' pStDate is read; otherwise the combined MonthlyTransactions covers the range.
-                If Month(pStDate) = Month(pEndDate) Then
+                If Month(pStDate) = Month(pEndDate) AndAlso Year(pStDate) = Year(pEndDate) Then
                     strTrnTable = GetTrnMonthTableName(pStDate, True)
                 Else
                     strTrnTable = "MonthlyTransactions"
@@ -163,7 +163,7 @@ Partial Public Class dAccounts
             End If
 
             If pCheckTrn Then
-                If Month(pStDate) = Month(pEndDate) Then
+                If Month(pStDate) = Month(pEndDate) AndAlso Year(pStDate) = Year(pEndDate) Then
                     strTrnTable = GetTrnMonthTableName(pStDate, True)
                 Else
                     strTrnTable = "MonthlyTransactions"
