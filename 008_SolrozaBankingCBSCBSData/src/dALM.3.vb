@@ -30,14 +30,14 @@ Partial Public Class dALM
                             If DBType = DataBaseTypeEnum.ORACLE Then
                                 ' A month limit is converted at 30 days, so 3M compares against
                                 ' 90.
-                                RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                RowCondition(Counter) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             End If
                             RowHead(Counter) = "Upto " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
                             If Val(ArrRow(Counter + 1)) = 0 Then
                                 If DBType = DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                    RowCondition(Counter + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 Else
                                     RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 End If
@@ -48,7 +48,7 @@ Partial Public Class dALM
                         Case 1 To 10
 
                             If DBType = DataBaseTypeEnum.ORACLE Then
-                                RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
+                                RowCondition(Counter) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
                             Else
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30)
                             End If
@@ -57,8 +57,8 @@ Partial Public Class dALM
 
                             If Val(ArrRow(Counter)) <> 0 Then
                                 If DBType = DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(Counter) = RowCondition(Counter) & " and (to_date('" & _
-                                                            WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                    RowCondition(Counter) = RowCondition(Counter) & " and (MaturityDate - to_date('" & _
+                                                            WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 Else
                                     RowCondition(Counter) = RowCondition(Counter) & " and DateDiff(dd,'" & _
                                                             WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
@@ -67,7 +67,7 @@ Partial Public Class dALM
                             End If
                             If Val(ArrRow(Counter + 1)) = 0 Then
                                 If DBType = DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                    RowCondition(Counter + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 Else
                                     RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                                 End If
@@ -83,8 +83,8 @@ Partial Public Class dALM
                         ' and the open-ended band at index 12.
                         Case 11
                             If DBType = DataBaseTypeEnum.ORACLE Then
-                                RowCondition(Counter) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
-                                                        " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                RowCondition(Counter) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
+                                                        " and (MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
                                 RowCondition(Counter) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter - 1) = 0, ArrRow(Counter - 1), Val(ArrRow(Counter - 1)) * 30) & _
                                                         " and DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) < " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
@@ -93,7 +93,7 @@ Partial Public Class dALM
                             RowHead(Counter) = ArrRow(Counter - 1) & IIf(ArrPeriod(Counter - 1) = 0, "D", "M") & " To " & ArrRow(Counter) & IIf(ArrPeriod(Counter) = 0, "D", "M")
 
                             If DBType = DataBaseTypeEnum.ORACLE Then
-                                RowCondition(Counter + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
+                                RowCondition(Counter + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             Else
                                 RowCondition(Counter + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) >= " & IIf(ArrPeriod(Counter) = 0, ArrRow(Counter), Val(ArrRow(Counter)) * 30)
                             End If
