@@ -38,7 +38,7 @@ Partial Public Class ClsReport2
                                 ' The working date is written with an explicit format and
                                 ' usCulture so the SQL date literal does not follow the thread's
                                 ' culture. A 3-month boundary becomes 90 days here.
-                                RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) < " _
+                                RowCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) < " _
                                                 & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                             Else
                                 ' The lower bound of 0 leaves out deposits maturing on or before
@@ -49,7 +49,7 @@ Partial Public Class ClsReport2
                             RowHead(I) = "Upto  " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
                             If Val(ArrRow(I + 1)) = 0 Then
                                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
+                                    RowCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) >= " _
                                                       & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                                 Else
                                     RowCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) >= " _
@@ -60,7 +60,7 @@ Partial Public Class ClsReport2
                             End If
                         Case 1 To 10
                             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) > " _
+                                RowCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) > " _
                                                   & IIf(ArrPeriod(I - 1) = 0, Val(ArrRow(I - 1)), Val(ArrRow(I - 1)) * 30)
                             Else
                                 RowCondition(I) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) > " _
@@ -71,7 +71,7 @@ Partial Public Class ClsReport2
                             RowHead(I) = ArrRow(I - 1) + 1 & IIf(ArrPeriod(I - 1) = 0, " Days ", " Months ")
                             If Val(ArrRow(I)) <> 0 Then
                                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(I) = RowCondition(I) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) <= " _
+                                    RowCondition(I) = RowCondition(I) & " and (MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) <= " _
                                                       & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                                 Else
                                     RowCondition(I) = RowCondition(I) & " and DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) <= " _
@@ -84,7 +84,7 @@ Partial Public Class ClsReport2
                             ' boundary.
                             If Val(ArrRow(I + 1)) = 0 Then
                                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                    RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
+                                    RowCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) >= " _
                                                       & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                                 Else
                                     RowCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) >= " _
@@ -99,8 +99,8 @@ Partial Public Class ClsReport2
                         ' The last boundary always also opens row 12 as "More than".
                         Case 11
                             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                RowCondition(I) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) > " _
-                                                  & IIf(ArrPeriod(I - 1) = 0, Val(ArrRow(I - 1)), Val(ArrRow(I - 1)) * 30) & " and (to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
+                                RowCondition(I) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) > " _
+                                                  & IIf(ArrPeriod(I - 1) = 0, Val(ArrRow(I - 1)), Val(ArrRow(I - 1)) * 30) & " and (MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) >= " _
                                                   & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                             Else
                                 RowCondition(I) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) > " _
@@ -109,7 +109,7 @@ Partial Public Class ClsReport2
                             End If
                             RowHead(I) = ArrRow(I - 1) & IIf(ArrPeriod(I - 1) = 0, " Days ", " Months ") & " To " & ArrRow(I) & IIf(ArrPeriod(I) = 0, " Days ", " Months ")
                             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                                RowCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "') - MaturityDate) >= " _
+                                RowCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')) >= " _
                                                   & IIf(ArrPeriod(I) = 0, Val(ArrRow(I)), Val(ArrRow(I)) * 30)
                             Else
                                 RowCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "',MaturityDate) >= " _
