@@ -111,7 +111,7 @@ Partial Public Class dALM
                             ColHead(I) = "Upto " & ArrCol(I) & IIf(ArrPeriod(I) = 0, "D", "M")
                             If Val(ArrCol(I + 1)) = 0 Then
                                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                                    ColCondition(I + 1) = "(to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "') - MaturityDate) > " & PeriodDays(I)
+                                    ColCondition(I + 1) = "(MaturityDate - to_date('" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "')) > " & PeriodDays(I)
                                 Else
                                     ColCondition(I + 1) = "DateDiff(dd,'" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "',MaturityDate) > " & PeriodDays(I)
                                 End If
