@@ -55,7 +55,7 @@ Partial Public Class dALM
                 If Not intTotAmt(Convert.ToString(row.Item("FORMULAfield")), "B5ABOVE", CShort(row.Item("ALMNo")), dAmt8) Then Exit Function
                 '----Insert into Report table
                 strSQL = GetSelectQuery("almreport") & " WHERE ALMREPNO =" & Val(ALMRepNo)
-                DtTemp = OpenDataTable(strSQL, DtTemp, TableName, True)
+                DtTemp = OpenDataTable(strSQL, DtTemp, "almreport", True)
                 rw = DtTemp.NewRow
                 rw.Item("ALMNo") = CInt(row.Item("ALMNo"))
                 rw.Item("ALMRepNo") = Val(ALMRepNo)
