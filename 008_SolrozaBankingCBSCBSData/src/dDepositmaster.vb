@@ -35,7 +35,7 @@ Public Class dDepositmaster
             ' A single past day (pFDate equal to pTDate, before the working date) fails the first
             ' test and keeps monthlytrnview.
             If pFDate <> pTDate And pTDate < CDate(pWorkingDate) Then
-                If Month(pFDate) = Month(pTDate) Then
+                If Month(pFDate) = Month(pTDate) And Year(pFDate) = Year(pTDate) Then
                     strProc = GetTrnMonthTableName(pFDate, True)
                 ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SqlServer Then
                     ' A # prefix makes this a SQL Server local temporary table, which exists only
@@ -150,7 +150,7 @@ Public Class dDepositmaster
             End If
 
             If pFDate <> pTDate And pTDate < CDate(pWorkingDate) Then
-                If Month(pFDate) = Month(pTDate) Then
+                If Month(pFDate) = Month(pTDate) And Year(pFDate) = Year(pTDate) Then
                     strProc = GetMonthTableName(pFDate)
                 Else
                     strProc = "MonthlyTransactions"
