@@ -856,12 +856,11 @@ Public Class dTrnRemitDetails
 
         Try
 
-            ' When both dates have the same month number, one month table is read. For example, 3
-            ' Mar to 28 Mar gives "Trn" & GetMonthName(3, True) & the year of FromTrnDate. Only
-            ' the month number is compared, and the year always comes from FromTrnDate. Otherwise
-            ' MonthlyTransactions is used.
+            ' When both dates fall in the same month of the same year, one month table is read. For
+            ' example, 3 Mar to 28 Mar gives "Trn" & GetMonthName(3, True) & the year of FromTrnDate.
+            ' Otherwise MonthlyTransactions is used.
             If Indicator = 1 Then
-                If Month(FromTrnDate) = Month(ToTrnDate) Then
+                If Month(FromTrnDate) = Month(ToTrnDate) And Year(FromTrnDate) = Year(ToTrnDate) Then
                     tbname = "Trn" & GetMonthName(Month(FromTrnDate), True) & Year(FromTrnDate)
                 Else
                     tbname = "MonthlyTransactions"
@@ -886,7 +885,7 @@ Public Class dTrnRemitDetails
                 End If
                 sSql = sSql & " ORDER BY TrnDate,Auto "
             ElseIf Indicator = 3 Then
-                If Month(FromTrnDate) = Month(ToTrnDate) Then
+                If Month(FromTrnDate) = Month(ToTrnDate) And Year(FromTrnDate) = Year(ToTrnDate) Then
                     tbname = "Trn" & GetMonthName(Month(FromTrnDate), True) & Year(FromTrnDate)
                 Else
                     tbname = "MonthlyTransactions"
