@@ -190,14 +190,13 @@ Partial Public Class ClsReport2
             ElseIf pCrdr = 3 Then '(cash payments / receipts)
                 SelTranType = "  (1,4) "
             End If
-            ' Both dates on the working date read the daily table. Month() compares the month
-            ' number only, so the same month in another year also takes the second branch. The
-            ' third test is always true when reached, so trntable is always set.
+            ' Both dates on the working date read the daily table; a start in the working month
+            ' reads that month's table, and any other range MonthlyTransactions.
             If CDate(pFDate) = WorkingDate And CDate(pTDate) = WorkingDate Then ' as per sir instruction on 16/01/07
                 trntable = "Dailytransactions"
-            ElseIf Month(pFDate) = Month(WorkingDate) Then
+            ElseIf Month(pFDate) = Month(WorkingDate) And Year(pFDate) = Year(WorkingDate) Then
                 trntable = GetTrnMonthTableName(pFDate, True)
-            ElseIf Month(pFDate) <> Month(WorkingDate) Or Month(pTDate) <> Month(WorkingDate) Then
+            Else
                 trntable = "MonthlyTransactions"
             End If
 
