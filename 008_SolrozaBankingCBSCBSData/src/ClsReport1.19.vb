@@ -20,7 +20,7 @@ Partial Public Class ClsReport1
                 ' where mStartDate differs from mWorkingDate.
                 mtable = GetTrnMonthTableName(mStartDate, True)
             End If
-            If mStartDate.Month <> mEndDate.Month Then
+            If mStartDate.Month <> mEndDate.Month Or mStartDate.Year <> mEndDate.Year Then
                 ' A range that spans months reads MonthlyTransactions instead of one month's
                 ' table.
                 mtable = "MonthlyTransactions"
