@@ -227,7 +227,7 @@ Partial Public Class clsReport5
 
                             mstrsql = mstrsql & " union all select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom" & _
                                                 " from dailytransactions d " & strUnionSQL & ") a"
-                        ElseIf fromDate.Month <> toDate.Month AndAlso toDate = mworkingdate Then
+                        ElseIf (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = mworkingdate Then
 
                             mstrsql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom into " & _
                                     mstrtmpTable & " from " & _
@@ -266,7 +266,7 @@ Partial Public Class clsReport5
                             mstrsql = mstrsql & " union all select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom" & _
                                                 " from dailytransactions d " & strUnionSQL & ") a"
 
-                        ElseIf fromDate.Month <> toDate.Month AndAlso toDate = mworkingdate Then
+                        ElseIf (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = mworkingdate Then
 
                             mstrsql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom" & _
                                         " from " & _
