@@ -127,7 +127,7 @@ Partial Public Class ClsReport2
                     lsql = lsql & " and mt.entryNode=" & mTerminalNo
                 End If
 
-                If mScrollDate.Month <> mScrollDateTo.Month AndAlso mScrollDateTo <> mWorkingDate Then
+                If (mScrollDate.Month <> mScrollDateTo.Month OrElse mScrollDate.Year <> mScrollDateTo.Year) AndAlso mScrollDateTo <> mWorkingDate Then
                     ' The date range spans two months and does not end on the working date, so the
                     ' same query is repeated against the second month's table. Removing rs strips
                     ' the INTO or CREATE TABLE clause, so only the first SELECT creates the temp
