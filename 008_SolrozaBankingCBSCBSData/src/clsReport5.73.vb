@@ -120,7 +120,7 @@ Partial Public Class clsReport5
                             mNatureOfAcc = " select * into " & trnTempMonthRecTable & " from (select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from " & tmpTrnMonth & " m " & SWhere
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from dailytransactions d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
                             mNatureOfAcc = mNatureOfAcc & " union all  select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from dailytransactions m " & SWhere & ") a"
-                        ElseIf fromDate.Month <> toDate.Month AndAlso toDate = workingdate Then
+                        ElseIf (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = workingdate Then
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from " & trnTaleName & " d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
                             mNatureOfAcc = " select * into " & trnTempMonthRecTable & " from (select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from " & trnTaleName & "  m " & SWhere
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from dailytransactions d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
@@ -147,7 +147,7 @@ Partial Public Class clsReport5
                             mNatureOfAcc = "create table " & trnTempMonthRecTable & " as select * from (select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from " & tmpTrnMonth & " m " & SWhere
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from dailytransactions d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
                             mNatureOfAcc = mNatureOfAcc & " union all select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from dailytransactions m " & SWhere & ") dual "
-                        ElseIf fromDate.Month <> toDate.Month AndAlso toDate = workingdate Then
+                        ElseIf (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = workingdate Then
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from " & trnTaleName & " d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
                             mNatureOfAcc = "create table " & trnTempMonthRecTable & " as select * from (select acno,amount,Type,status,authorised,trndate," & CrDrValue & " from " & trnTaleName & " m " & SWhere
                             CrDrValue = "case when crdr in (3,6) and vouchertakenfrom=13 then crdr-2 when crdr in (3,6) and tdbatchnumber in (select tdbatchnumber from dailytransactions d where d.trndate=m.trndate and d.crdr in (1,4)) then crdr-2 Else crdr End crdr "
