@@ -87,7 +87,7 @@ Partial Public Class clsReport4
                                                     trnTypeTB = trnTypeTB & " union all select acno,amount,Type,status,authorised,trndate,crdr from dailytransactions " & mCond1 & ") a"
                                                 Else
 
-                                                    If FromDate.Month <> ToDate.Month AndAlso ToDate = mworkingdate Then
+                                                    If (FromDate.Month <> ToDate.Month OrElse FromDate.Year <> ToDate.Year) AndAlso ToDate = mworkingdate Then
                                                         trnTypeTB = " select acno,amount,Type,status,authorised,trndate,crdr into " & mTrnYear & " from (select acno,amount,Type,status,authorised,trndate,crdr from monthlytransactions " & mCond1
                                                         trnTypeTB = trnTypeTB & " union all select acno,amount,Type,status,authorised,trndate,crdr from dailytransactions" & mCond1 & ") a"
                                                     Else
@@ -117,7 +117,7 @@ Partial Public Class clsReport4
                                                     trnTypeTB = "create table " & mTrnYear & " as select * from (select acno,amount,Type,status,authorised,trndate,crdr from " & trnTypeTB & mCond1
                                                     trnTypeTB = trnTypeTB & " union all select acno,amount,Type,status,authorised,trndate,crdr from dailytransactions " & mCond1 & ") dual "
                                                 Else
-                                                    If FromDate.Month <> ToDate.Month AndAlso ToDate = mworkingdate Then
+                                                    If (FromDate.Month <> ToDate.Month OrElse FromDate.Year <> ToDate.Year) AndAlso ToDate = mworkingdate Then
                                                         trnTypeTB = "create table " & mTrnYear & " as select * from (select acno,amount,Type,status,authorised,trndate,crdr from monthlytransactions " & mCond1
                                                         trnTypeTB = trnTypeTB & " union all select acno,amount,Type,status,authorised,trndate,crdr from dailytransactions" & mCond1 & ") dual "
                                                     Else
