@@ -85,7 +85,7 @@ Partial Public Class ClsReport2
                     ' UNION ALL keeps rows that look identical in both sources, so each one is
                     ' summed in the turnover. The closing parenthesis belongs to this daily part.
                     STRBaseTable = STRBaseTable & " union all select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions " & strCondition & ")"
-                ElseIf FromDate.Month <> ToDate.Month AndAlso ToDate = mworkingdate Then
+                ElseIf (FromDate.Month <> ToDate.Month OrElse FromDate.Year <> ToDate.Year) AndAlso ToDate = mworkingdate Then
                     STRBaseTable = "(select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from monthlytransactions " & strCondition
                     STRBaseTable = STRBaseTable & " union all select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions" & strCondition & ")"
                 Else
