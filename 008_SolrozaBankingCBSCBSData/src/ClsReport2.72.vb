@@ -444,7 +444,7 @@ Partial Public Class ClsReport2
                 tableName = GetTrnMonthTableName(FromDate, True)
                 tableName = "(select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from " & tableName & condition
                 tableName = tableName & " union all select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions " & condition & ")"
-            ElseIf FromDate.Month <> ToDate.Month AndAlso ToDate = mworkingdate Then
+            ElseIf (FromDate.Month <> ToDate.Month OrElse FromDate.Year <> ToDate.Year) AndAlso ToDate = mworkingdate Then
                 tableName = "(select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from monthlytransactions " & condition
                 tableName = tableName & " union all select acno,transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions" & condition & ")"
             Else
