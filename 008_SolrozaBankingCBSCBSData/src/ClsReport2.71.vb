@@ -331,7 +331,7 @@ Partial Public Class ClsReport2
                     sQry = " select acno,amount,Type,status,authorised,trndate,crdr,particulars into " & trnMonthTbl & " from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,d.particulars from " & sQry & " d inner join " & accTbl & " a on d.acno = a.acno " & trnDtlStr & " union all " & _
                                                         "select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,d.particulars from dailytransactions d inner join " & accTbl & " a on d.acno = a.acno " & trnDtlStr & ") a"
 
-                ElseIf fromDate.Month <> toDate.Month AndAlso toDate = mworkingdate Then
+                ElseIf (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = mworkingdate Then
 
                     sQry = " select acno,amount,Type,status,authorised,trndate,crdr,particulars into " & trnMonthTbl & " from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,d.particulars from monthlytrnview d inner join " & accTbl & " a on d.acno = a.acno " & trnDtlStr & " union all " & _
                                                         "select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,d.particulars from dailytransactions d inner join " & accTbl & " a on d.acno = a.acno " & trnDtlStr & ") a"
