@@ -58,7 +58,7 @@ Partial Public Class ClsReport2
                 sTrncond = "(select transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from " & sTrncond & sToDateCondition
                 sTrncond &= " union all select transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions " & sToDateCondition & ")"
             Else
-                If fromDate.Month <> toDate.Month AndAlso toDate = workingdate Then
+                If (fromDate.Month <> toDate.Month OrElse fromDate.Year <> toDate.Year) AndAlso toDate = workingdate Then
                     sTrncond = "(select transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from monthlytransactions " & sToDateCondition
                     sTrncond &= " union all select transactioncode,BranchCode,crdr,actype,amount,vouchertype,Type,status,authorised,trndate from dailytransactions" & sToDateCondition & ")"
                 Else
