@@ -65,7 +65,7 @@ Partial Public Class ClsReport1
             ElseIf mStartDate <> mWorkingDate AndAlso mEndDate <> mWorkingDate AndAlso mStartDate.Month = mEndDate.Month AndAlso mStartDate.Year = mEndDate.Year Then
                 'Take Monthly Transactions
                 trntable = " (select m.acno,m.actype,m.crdr,m.amount,m.status,m.authorised,m.trndate from " & GetTrnMonthTableName(mStartDate, True) & "  m inner join accounts a on m.acno=a.acno " & brFilter.ToString & " and m.status=0 and m.authorised=1 and m.trndate between '" & strDate & "' and '" & strEndDate & "')"
-            ElseIf mStartDate.Month <> mEndDate.Month AndAlso mEndDate = mWorkingDate Then
+            ElseIf (mStartDate.Month <> mEndDate.Month OrElse mStartDate.Year <> mEndDate.Year) AndAlso mEndDate = mWorkingDate Then
                 ' The range spans months and ends on the working date, so the combined monthly
                 ' table is read together with today's DailyTransactions.
                 trntable = " (select m.acno,m.actype,m.crdr,m.amount,m.status,m.authorised,m.trndate from MonthlyTransactions  m inner join accounts a on m.acno=a.acno " & brFilter.ToString & " and m.status=0 and m.authorised=1 and m.trndate between '" & strDate & "' and '" & strEndDate & "' " & _
