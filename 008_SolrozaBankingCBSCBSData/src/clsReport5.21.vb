@@ -80,9 +80,9 @@ Partial Public Class clsReport5
                         ' by SELECT ... INTO.
                         strTmpTrnFrom = "#TmpTrnScBr" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                         strTmpInto = " Into " & strTmpTrnFrom & " "
-                        ' Only the month numbers are compared. Equal months read one month table,
+                        ' A range inside one month and year reads that month table,
                         ' and anything else reads the multi-month view.
-                        If mSDate.Month = mEDate.Month Then
+                        If mSDate.Month = mEDate.Month And mSDate.Year = mEDate.Year Then
                             strTableName = GetTrnMonthTableName(mSDate, True)
                         Else
                             strTableName = "MonthlyTrnView"
