@@ -340,7 +340,7 @@ Partial Public Class ClsReport1
                         mInnerTrnSql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom,auto into " & str1 & _
                         " from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from " & mFromTrnTable & " d " & mTmpCondition
                         mInnerTrnSql = mInnerTrnSql & " union all select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from dailytransactions d " & mTmpCondition & ") a"
-                    ElseIf fromDate.Month <> ToDate.Month And ToDate = mWorkingDate Then '24/02/07 01/03/07 
+                    ElseIf (fromDate.Month <> ToDate.Month Or fromDate.Year <> ToDate.Year) And ToDate = mWorkingDate Then '24/02/07 01/03/07 
 
                         mInnerTrnSql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom,auto into " & str1 & _
                                 " from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from monthlytrnview d " & mTmpCondition
@@ -368,7 +368,7 @@ Partial Public Class ClsReport1
                         mInnerTrnSql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom,auto  " & _
                         "from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from " & mFromTrnTable & " d " & mTmpCondition
                         mInnerTrnSql = mInnerTrnSql & " union all select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from dailytransactions d " & mTmpCondition & ") a"
-                    ElseIf fromDate.Month <> ToDate.Month And ToDate = mWorkingDate Then '24/02/07 01/03/07 
+                    ElseIf (fromDate.Month <> ToDate.Month Or fromDate.Year <> ToDate.Year) And ToDate = mWorkingDate Then '24/02/07 01/03/07 
 
                         mInnerTrnSql = " select acno,amount,Type,status,authorised,trndate,crdr,vouchertakenfrom,auto" & _
                                 " from (select d.acno,d.amount,d.Type,d.status,d.authorised,d.trndate,d.crdr,vouchertakenfrom,d.auto from monthlytrnview d " & mTmpCondition
