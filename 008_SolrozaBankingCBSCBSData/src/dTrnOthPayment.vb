@@ -105,7 +105,7 @@ Public Class dTrnOthPayment
                     strtrnTable = "MonthlyTransactions"
                 End If
             End If
-            If Month(StDate) <> Month(Endate) Then
+            If Month(StDate) <> Month(Endate) Or CDate(StDate).Year <> CDate(Endate).Year Then
                 If CDate(Endate) = CDate(workingdate) Then
                     strtrnTable = "( select acno,amount,auto,trndate,status,authorised,type " & _
                                   "from MonthlyTransactions union "
