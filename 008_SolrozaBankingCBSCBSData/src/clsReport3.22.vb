@@ -228,11 +228,11 @@ Partial Public Class clsReport3
 
                     str_Dtr = str_Dtr & " union select trndate,branchcode,auto,status,authorised,type,CrDr,amount from Dailytransactions) "
 
-                ElseIf Month(mOpeningdate) <> Month(mworkingdate) AndAlso mClosingDate <> mworkingdate Then
+                ElseIf (Month(mOpeningdate) <> Month(mworkingdate) OrElse Year(mOpeningdate) <> Year(mworkingdate)) AndAlso mClosingDate <> mworkingdate Then
                     str_Dtr = " (select trndate,branchcode,auto,status,authorised,type,CrDr,amount from MonthlyTransactions where trndate between '" & _
                             GetDateStringForSQL(mOpeningdate, False) & _
                             "' and '" & GetDateStringForSQL(mClosingDate, False) & "')"
-                ElseIf Month(mOpeningdate) <> Month(mworkingdate) AndAlso mClosingDate = mworkingdate Then
+                ElseIf (Month(mOpeningdate) <> Month(mworkingdate) OrElse Year(mOpeningdate) <> Year(mworkingdate)) AndAlso mClosingDate = mworkingdate Then
                     str_Dtr = " (select trndate,branchcode,auto,status,authorised,type,CrDr,amount from MonthlyTransactions where trndate between '" & _
                             GetDateStringForSQL(mOpeningdate, False) & _
                             "' and '" & GetDateStringForSQL(mClosingDate, False) & "' "
