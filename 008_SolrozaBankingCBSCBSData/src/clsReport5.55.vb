@@ -124,7 +124,7 @@ Partial Public Class clsReport5
                 mTableName = GetTrnMonthTableName(mStartDate, True)
             End If
 
-            If mStartDate.Month <> mEndDate.Month Then
+            If mStartDate.Month <> mEndDate.Month Or mStartDate.Year <> mEndDate.Year Then
                 mTableName = "MonthlyTransactions"
             End If
 
