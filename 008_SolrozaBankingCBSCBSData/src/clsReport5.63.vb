@@ -266,7 +266,7 @@ Partial Public Class clsReport5
                 If acOpenFromDate <> mworkingdate And acOpenFromDate.Month = acOpenToDate.Month And acOpenFromDate.Year = acOpenToDate.Year Then
                     strTable = GetTrnMonthTableName(acOpenFromDate, True)
                 End If
-                If acOpenFromDate.Month <> acOpenToDate.Month Then
+                If acOpenFromDate.Month <> acOpenToDate.Month Or acOpenFromDate.Year <> acOpenToDate.Year Then
                     strTable = "MonthlyTrnView"
                 End If
                 ' Gurrantor starts empty and is filled in from the surety query below. TranType
