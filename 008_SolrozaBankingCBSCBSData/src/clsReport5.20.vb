@@ -93,7 +93,7 @@ Partial Public Class clsReport5
                     ' for that month is used. Otherwise the rows come from MonthlyTrnView.
                     mTempTable = "#TmpTrn" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                     mToSelect = " Into " & mTempTable & " "
-                    If mSDate.Month = mEDate.Month Then
+                    If mSDate.Month = mEDate.Month And mSDate.Year = mEDate.Year Then
                         mStrSelTempTable = GetTrnMonthTableName(mSDate, True)
                     Else
                         mStrSelTempTable = "MonthlyTrnView"
