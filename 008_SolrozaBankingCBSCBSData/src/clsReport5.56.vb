@@ -33,7 +33,7 @@ Partial Public Class clsReport5
                 mTrnMonthTableName = GetTrnMonthTableName(mStTrnDt, True)
             End If
 
-            If mStTrnDt.Month <> mEndTrnDt.Month Then
+            If mStTrnDt.Month <> mEndTrnDt.Month Or mStTrnDt.Year <> mEndTrnDt.Year Then
                 mTrnMonthTableName = "monthlytrnview"
             End If
 
