@@ -36,7 +36,7 @@ Partial Public Class clsReport4
                 ' range reads monthlytrnview.
                 If mvarStDate = mworkingdate And mvarEnDate = mworkingdate Then
                     mTableName = "DailyTransactions"
-                ElseIf Month(mvarStDate) = Month(mvarEnDate) And mvarStDate <> mworkingdate And mvarEnDate <> mworkingdate Then 'check month of two dates
+                ElseIf Month(mvarStDate) = Month(mvarEnDate) And Year(mvarStDate) = Year(mvarEnDate) And mvarStDate <> mworkingdate And mvarEnDate <> mworkingdate Then 'check month of two dates
                     mTableName = GetTrnMonthTableName(mvarStDate, True)
                 Else
                     mTableName = "monthlytrnview"
