@@ -87,7 +87,7 @@ Partial Public Class clsReport4
             If fdate = mworkingdate And tdate = mworkingdate Then
                 strDailyTables = "DailyTransactions"
                 mrowCounter = 1
-            ElseIf Month(fdate) = Month(tdate) And fdate <> mworkingdate And tdate <> mworkingdate Then
+            ElseIf Month(fdate) = Month(tdate) And Year(fdate) = Year(tdate) And fdate <> mworkingdate And tdate <> mworkingdate Then
                 strDailyTables = GetTrnMonthTableName(fdate, True)
                 mrowCounter = 1
             Else
