@@ -32,7 +32,7 @@ Partial Public Class clsReport4
             If FromDate = mworkingdate And ToDate = mworkingdate Then
                 tebname = "DailyTransactions"
                 rpttype = 1
-            ElseIf Month(FromDate) = Month(ToDate) And FromDate <> mworkingdate And ToDate <> mworkingdate Then
+            ElseIf Month(FromDate) = Month(ToDate) And Year(FromDate) = Year(ToDate) And FromDate <> mworkingdate And ToDate <> mworkingdate Then
                 ' Both ends in the same month and neither is the working date, so the single month
                 ' table named for FromDate is used with rpttype 1.
                 tebname = GetTrnMonthTableName(FromDate, True)
