@@ -45,10 +45,9 @@ Partial Public Class clsReport4
                     strTempTableName = "DailyTransactions"
                     intCaseNo = 1
                 Else
-                    ' Month() compares only the month number, so the years of the two dates are
-                    ' not checked here. A range inside one month that avoids the working date
-                    ' reads the per-month table returned by GetTrnMonthTableName.
-                    If Month(Stdate) = Month(EnDate) And Stdate <> mworkingdate And EnDate <> mworkingdate Then
+                    ' A range inside one month and year that avoids the working date reads the
+                    ' per-month table returned by GetTrnMonthTableName.
+                    If Month(Stdate) = Month(EnDate) And Year(Stdate) = Year(EnDate) And Stdate <> mworkingdate And EnDate <> mworkingdate Then
                         strTempTableName = GetTrnMonthTableName(Stdate, True)
                         intCaseNo = 1
                     Else
