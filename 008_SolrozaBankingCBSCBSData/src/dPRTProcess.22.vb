@@ -208,7 +208,7 @@ Partial Public Class dPRTProcess
                 ' Everything else unions daily and monthly rows.
                 If fromDate = mWorkingDate AndAlso toDate = mWorkingDate Then
                     sourceTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from Dailytransactions)"
-                ElseIf fromDate.Month = toDate.Month AndAlso toDate.Year = mWorkingDate.Year AndAlso toDate <> mWorkingDate Then
+                ElseIf fromDate.Month = toDate.Month AndAlso fromDate.Year = toDate.Year AndAlso toDate.Year = mWorkingDate.Year AndAlso toDate <> mWorkingDate Then
                     sourceTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(fromDate, True) & " )"
                 ElseIf fromDate <> toDate AndAlso toDate <> mWorkingDate Then
                     sourceTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from monthlytransactions where trndate between '" & GetDateStringForSQL(fromDate, False) & "' and '" & GetDateStringForSQL(toDate, False) & "')"
