@@ -151,7 +151,7 @@ Partial Public Class ClsReport2
                 ' MonthlyTransactions.
                 If stDate = CDate(WorkingDate) And endDate = CDate(WorkingDate) Then
                     mTableName = "DailyTransactions"
-                ElseIf Month(stDate) = Month(endDate) And Year(endDate) = Year(CDate(WorkingDate)) Then
+                ElseIf Month(stDate) = Month(endDate) And Year(stDate) = Year(endDate) And Year(endDate) = Year(CDate(WorkingDate)) Then
                     mTableName = GetTrnMonthTableName(stDate, True)
                 Else
                     mTableName = "MonthlyTransactions"
