@@ -122,7 +122,7 @@ Partial Public Class dALM
         Try
             Dim strSelectSQL As String
             strSelectSQL = dbHelper.GetSelectQuery("almreport")
-            dt = OpenDataTable(strSelectSQL, TableName, True)
+            dt = OpenDataTable(strSelectSQL, "almreport", True)
 
             dtr = dt.NewRow
             dtr("ALMNo") = ALMNo
@@ -140,6 +140,7 @@ Partial Public Class dALM
             dtr("b3_4") = cur3_4
             dtr("b4_5") = cur4_5
             dtr("b5above") = cur5ABOVE
+            dt.Rows.Add(dtr)
             GetALMReportInsert = UpdateDataTable(dt, True)
             If Not GetALMReportInsert Then
                 strError = " Record Not Inserted "
@@ -300,6 +301,9 @@ Partial Public Class dALM
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = workingdate
                 ' With userid "U1" and terminal 3 this reads "User ID : U1/3".
                 CType(Rpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = "User ID : " & userid & "/" & terminalid
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             GetALMReport = Rpt.m_Report
