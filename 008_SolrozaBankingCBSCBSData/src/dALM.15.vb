@@ -317,7 +317,6 @@ Partial Public Class dALM
                                 ' the first band.
                                 c2 = c2 + IIf(varPrinciple = 0, 0, Math.Abs(varPrinciple) / 100000)
                             End If
-                            If odrALM.RowState = DataRowState.Detached Then odtlm.Rows.Add(odrALM)
                         Next
                     End If
 

@@ -140,7 +140,6 @@ Partial Public Class dALM
                                 varLessThan14 = varLessThan14 + IIf(lDRdue.Item("Amount") = 0, 0, Abs(lDRdue.Item("Amount")) / 100000)
                             End If
                         End With
-                        If lDRdue.RowState = DataRowState.Detached Then lDT.Rows.Add(lDRdue)
                     Next
                 End If
 
@@ -211,7 +210,6 @@ Partial Public Class dALM
                 If Not UpdateDataTable(lRepDT, True) Then
                     GoTo CleanUp
                 End If
-                If lDR.RowState = DataRowState.Detached Then lTransDS.Rows.Add(lDR)
             Next
 
             getBillsRec = True
