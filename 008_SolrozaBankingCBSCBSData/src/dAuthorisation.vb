@@ -192,8 +192,8 @@ Public Class dAuthorisation : Inherits DataCommon
                                                     "+ NVL((select NVL(sum(amount),0) from dailytransactions where crdr < 4 and status = 0 and authorised = 0 and type < 26 and acno = al.acno),0) " & _
                                                     "- NVL((select NVL(sum(amount),0) from dailytransactions where crdr > 3  and status = 0 and authorised = 0 and type < 26 and acno =  al.acno),0) " & _
                                                     "- NVL(FreezingAmount,0) +  " & _
-                                                    "NVL((select NVL(sum(drawingpower),0)-NVL(sum((select NVL(sum(frozenamount),0) from frozenlimit f " & _
-                                                    "where f.acno=al.acno and '" & WorkingDate.ToString(SQLDATEFORMAT) & "'  between f.frozenfrom and f.frozenupto and f.authorised=1 and NVL(f.status,0)<>9 group by f.acno ))" & _
+                                                    "NVL((select NVL(sum(drawingpower),0)-NVL((select NVL(sum(frozenamount),0) from frozenlimit f " & _
+                                                    "where f.acno=al.acno and '" & WorkingDate.ToString(SQLDATEFORMAT) & "'  between f.frozenfrom and f.frozenupto and f.authorised=1 and NVL(f.status,0)<>9 group by f.acno )" & _
                                                     ",0) from LimitAccount l where acno=al.acno " & strTrnFor & " and NVL(status,0)<>9 and l.authorised=0),0) " & _
                                                     "+ (select NVL((select sum((NVL(d.DepositAmount, 0) - NVL(d.PartWithdrawal, 0) + NVL(d.InterestAmount, 0) - NVL(d.PartwithdrawalDue, 0) - NVL(d.InterestPaid, 0) + NVL(d.PartwithdrawalPaid, 0) - NVL(d.CummulativeTax, 0) + NVL(d.PartwithdrawalTax, 0) + NVL(d.ExcessInterest, 0))) from depositmaster d where d.acno = t.TDLinkAccount and NVL(d.status,0) <> 9 group by d.acno), 0) from accountmaster a, tdlink t Where a.Acno = t.Acno and a.acno = al.acno) FlxBalance" & _
                                                     " from accountmaster where acno = al.acno),0) WithdrawableFund, "
@@ -341,6 +341,11 @@ Public Class dAuthorisation : Inherits DataCommon
                                    GetIsNullForSQL() & "(ct.status,0)=0 and ct.authorised=0 " & _
                                   " and " & GetIsNullForSQL() & "(cs.SlipAmount,0)=0 " & _
                                  " and b.citycode =cb.citycode and b.code= " & BranchID & strSectionWise & strNodeCondition
+                        If Not IsNothing(iClgType) Then
+                            If iClgType > 0 Then
+                                strQuery = strQuery & " and ct.clgtype=" & Val(iClgType)
+                            End If
+                        End If
                         ' Cheques booked through a slip are not listed one by one. The first
                         ' select keeps only rows with no slip amount, and this second select lists
                         ' slip rows with batchauto as recno and the slip amount as amount. UNION
@@ -357,7 +362,7 @@ Public Class dAuthorisation : Inherits DataCommon
                     End If
                     ' These conditions are appended after the union, so in the two-part query they
                     ' land in the second select only. The first select already carries the node
-                    ' condition.
+                    ' and clearing-type conditions.
                     If Not IsNothing(iClgType) Then
                         If iClgType > 0 Then
                             strQuery = strQuery & " and ct.clgtype=" & Val(iClgType)
@@ -615,7 +620,7 @@ Public Class dAuthorisation : Inherits DataCommon
                 Case EnumClass.AuthoIDEnum.AccountCorrectionAutho
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate " &
-                                    "from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u " &
+                                    "from accounts a,users u " &
                                     " where a.lastcorrectionopr=u.code and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise & " order by a.acno "
                     Else
                         If BankNature = EnumClass.BankNatureEnum.SelveTec Then
