@@ -123,15 +123,14 @@ Public Class dBCTTParameters
                     retvalue = 0
                 Else
                     If iAccountTotalAmount >= iLimit Then
-                        ' The product passes through Single, which holds about seven significant
-                        ' digits, before it is rounded to 2 places.
-                        retvalue = CSng(iTrnAmount * iTax / 100)
+                        ' The product is worked out in Decimal before it is rounded to 2 places.
+                        retvalue = iTrnAmount * CDec(iTax) / 100
                         AmountForTax = iTrnAmount
                         TaxApplicable = iTax
                     Else
                         AmountForTax = iAccountTotalAmount + iTrnAmount
                         TaxApplicable = iTax
-                        retvalue = CSng(AmountForTax * iTax / 100)
+                        retvalue = AmountForTax * CDec(iTax) / 100
                     End If
                     retvalue = Math.Round(retvalue, 2)
                 End If
@@ -158,7 +157,7 @@ Public Class dBCTTParameters
                     If iTrnAmount >= iLimit Then
                         AmountForTax = iTrnAmount
                         TaxApplicable = iTax
-                        retvalue = CSng(iTrnAmount * iTax / 100)
+                        retvalue = iTrnAmount * CDec(iTax) / 100
                         retvalue = Math.Round(retvalue, 2)
                     End If
 
