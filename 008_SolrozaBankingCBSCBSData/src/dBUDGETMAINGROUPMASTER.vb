@@ -30,7 +30,7 @@ Public Class dBUDGETMAINGROUPMASTER
             If DBType = DataBaseTypeEnum.oracle Then
                 For Each drowcheck As DataRow In dt.Rows
                     If drowcheck.RowState = DataRowState.Added Then
-                        dt.Rows(0)("code") = Val(GetNextSequenceValue("SEQ_BUDGETMAINGROUPMASTER"))
+                        drowcheck("code") = Val(GetNextSequenceValue("SEQ_BUDGETMAINGROUPMASTER"))
                     End If
                 Next
             End If
@@ -47,7 +47,7 @@ Public Class dBUDGETMAINGROUPMASTER
             Dim sFilter As String
             If pcode <> 0 Then sFilter = " and code = " & pcode
             sSql = "Select * From BUDGETMAINGROUPMASTER" & _
-                   " where " & GetIsNullForSQL() & "(Status,0) <> 9" & _
+                   " where " & GetIsNullForSQL() & "(Status,0) <> 9" & sFilter & _
                    " Order By code "
             Return MyBase.OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
