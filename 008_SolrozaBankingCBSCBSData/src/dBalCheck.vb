@@ -51,7 +51,7 @@ Public Class dBalCheck
     Public Function DeleteBalCheckRecords(ByVal WorkingDate As Date) As Boolean
         Try
             ' This always returns True unless the delete throws.
-            ExecuteQuery("delete from balcheck where transactiondate = '" & GetDateStringForSQL(WorkingDate, False) & "'", True, 180)
+            ExecuteQuery("delete from balcheck where trndate = '" & GetDateStringForSQL(WorkingDate, False) & "'", True, 180)
             Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteBalCheckRecords", gModuleName, True)
@@ -555,7 +555,7 @@ Public Class dBalCheck
     Public Function getaccumulatedint(ByVal dblAcno As Double) As Decimal
         Try
             Dim objscr As Object
-            Dim strquery As String = " select isnull(SUM(amount),0) from dailytransactions where isnull(status,0) = 0 and crdr > 0 and crdr > 3 and type > 0 and type < 26 and authorised = 1 and acno = " & dblAcno
+            Dim strquery As String = " select isnull(SUM(amount),0) from dailytransactions where isnull(status,0) = 0 and crdr > 0 and crdr < 4 and type > 0 and type < 26 and authorised = 1 and acno = " & dblAcno
             objscr = ExecuteScalar(strquery, True)
             If Not objscr Is Nothing Then
                 Return objscr
@@ -985,9 +985,9 @@ Public Class dBalCheck
 
                     '-------Fetch Debits Based on Non-Deposit 
                     sQuery = "Update t set Debits= ab.amount " & _
-                            " from (select m.acno,m.depositnumber,SUM(m.Amount) Amount from " & sViewName & " m " & _
+                            " from (select m.acno,SUM(m.Amount) Amount from " & sViewName & " m " & _
                             " where m.TrnDate between '" & GetDateStringForSQL(pStartDate, False) & "' and '" & GetDateStringForSQL(pWorkingDate, False) & "' and m.Status=0 and m.authorised=1 " & _
-                            " and m.type < 26 and m.BranchCode=" & pBranchCode & " and m.AcType=" & pActype & " and m.CrDr>3 group by m.Acno,m.DepositNumber) ab, " & tmp2BalChk & " t " & _
+                            " and m.type < 26 and m.BranchCode=" & pBranchCode & " and m.AcType=" & pActype & " and m.CrDr>3 group by m.Acno) ab, " & tmp2BalChk & " t " & _
                             " where ab.Acno = t.Acno "
                     Call ExecuteQuery(sQuery, False, 180)
                 Else
