@@ -133,7 +133,7 @@ Public Class dBalanceSheetFinalGroup
     End Function
     Public Function RemoveAllIndex(ByVal pSubGroupCode As Integer) As Boolean
         Try
-            Dim strQuery As String = "Update BalanceSheetFinalGroup Set IndexId = Null where Code = " & pSubGroupCode
+            Dim strQuery As String = "Update BalanceSheetFinalGroup Set IndexId = Null where SubGroupCode = " & pSubGroupCode
             ExecuteQuery(strQuery, True, 180)
             RemoveAllIndex = True
         Catch ex As Exception
