@@ -37,7 +37,7 @@ Public Class dBalanceSheetGroupMst
             Dim nextCode As Int64 = GetNextCode()
             ' The display order comes from the first row's BalanceSheetType and is used for every
             ' added row, so all added rows are expected to share that type.
-            Dim nextIndex As Int64 = GetNextIndex(dt.Rows(0)("BalanceSheetType"))
+            Dim nextIndex As Int64 = GetNextIndex(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("BalanceSheetType", DataRowVersion.Original), dt.Rows(0)("BalanceSheetType")))
             For Each row As DataRow In dt.Rows
                 ' Only new rows are numbered. Modified and deleted rows keep their Code and
                 ' IndexId and are passed through to the update.
