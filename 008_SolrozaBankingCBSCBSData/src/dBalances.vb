@@ -174,13 +174,13 @@ Public Class dBalances
                 ExecuteQuery(SqlStr, True, 180)
                 If getBankNature() = 15 Then
                     SqlStr = "Delete Balances Where TrnDate = '" & pTrnDate.ToString(SQLDATEFORMAT(False)) & "' and acno in(select A.acno from accounts a,accountmaster am " & _
-                         "where a.acno =am.acno and a.basetype =5 and isnull(am.InterestIndDr,0)=2 and isnull(am.NPACode,0) > 0)"
+                         "where a.acno =am.acno and a.basetype =5 and nvl(am.InterestIndDr,0)=2 and nvl(am.NPACode,0) > 0)"
                     ExecuteQuery(SqlStr, True, 180)
                     SqlStr = "Insert  into Balances (Acno, trndate, openingbalance, closingbalance, " & _
                         "branchcode) select distinct d.acno, d.trndate, " & _
-                        "isnull(a.openingbalance,0) as OpeningBalance,(isnull(m.clearbalance,0)) as ClosingBalance, " & _
+                        "nvl(a.openingbalance,0) as OpeningBalance,(nvl(m.clearbalance,0)) as ClosingBalance, " & _
                         "a.branchcode as BranchCode from DailyTransactions D, Accounts a, AccountMaster M " & _
-                        "Where d.Acno = a.Acno And d.Acno = m.Acno and a.acno=m.acno and a.basetype=5 and isnull(m.InterestIndDr,0)=2 and isnull(m.NPACode,0) > 0 order by d.acno"
+                        "Where d.Acno = a.Acno And d.Acno = m.Acno and a.acno=m.acno and a.basetype=5 and nvl(m.InterestIndDr,0)=2 and nvl(m.NPACode,0) > 0 order by d.acno"
                     ExecuteQuery(SqlStr, True, 180)
                 End If
 
@@ -190,9 +190,9 @@ Public Class dBalances
                     " nvl(a.openingbalance,0),   " & _
                     " (select nvl(sum(depositamount),0) - nvl(sum(PartWithdrawal),0) " & _
                     "  + nvl(sum(InterestAmount),0) - nvl(sum(PartwithdrawalDue),0)  " & _
-                    "  - (nvl(sum(InterestPaid),0 - nvl(sum(PartwithdrawalPaid),0)) " & _
+                    "  - (nvl(sum(InterestPaid),0) - nvl(sum(PartwithdrawalPaid),0)) " & _
                     "  - (nvl(sum(CummulativeTax),0) - nvl(sum(PartwithdrawalTax),0)) " & _
-                    "  + nvl(sum(ExcessInterest),0)) as closingbalance   " & _
+                    "  + nvl(sum(ExcessInterest),0) as closingbalance   " & _
                     " from depositmaster where depositmaster.acno = a.acno), a.branchcode as BranchCode " & _
                     " from accounts a ,accounttype t where a.actype = t.code and UPPER(a.currencycode)=UPPER(t.currencycode) and t.basetype = 6 " & _
                     "and a.acno in (select distinct acno from dailytransactions  where status = 0 and authorised = 1 and type between 0 and 26) "
@@ -281,7 +281,7 @@ Public Class dBalances
                  " isnull(a.openingbalance,0),   " & _
                  " (select isnull(sum(depositamount),0) - isnull(sum(PartWithdrawal),0) " & _
                  "  + isnull(sum(InterestAmount),0) - isnull(sum(PartwithdrawalDue),0)  " & _
-                 "  - (isnull(sum(InterestPaid),0 - isnull(sum(PartwithdrawalPaid),0))) " & _
+                 "  - (isnull(sum(InterestPaid),0) - isnull(sum(PartwithdrawalPaid),0)) " & _
                  "  - (isnull(sum(CummulativeTax),0) - isnull(sum(PartwithdrawalTax),0)) " & _
                  "  + isnull(sum(ExcessInterest),0) as closingbalance   " & _
                  " from depositmaster where depositmaster.acno = a.acno), a.branchcode as BranchCode " & _
@@ -423,10 +423,9 @@ Public Class dBalances
                 "From ( " & _
                 "select a.acno,a.name, nvl(case when min(b.trndate)='" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' then min(b.closingbalance) else " & _
                 "case when min(b.openingbalance)<min(b.closingbalance) then min(b.openingbalance) else min(b.closingbalance) end end,min(a.openingbalance)) clbal, " & _
-                "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a LEFT OUTER JOIN balances b ON a.acno=b.acno,currency c,accounttype a1 where a.acno between " & pFromAcNo & " and " & pToAcNo & " and nvl(a.status,0)<>9 and " & _
+                "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a LEFT OUTER JOIN balances b ON a.acno=b.acno and b.trndate between '" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pToDate.ToString(SQLDATEFORMAT(False)) & "',currency c,accounttype a1 where a.acno between " & pFromAcNo & " and " & pToAcNo & " and nvl(a.status,0)<>9 and " & _
                 "(a.authorised=0 or a.authorised is null) and UPPER(a.currencycode)=UPPER(c.code) and UPPER(a.currencycode)=UPPER(a1.currencycode) and " & _
-                "a.actype=a1.code and a.openingdate between '" & pAcOpenFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pAcOpenToDate.ToString(SQLDATEFORMAT(False)) & "' and " & _
-                "b.trndate between '" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pToDate.ToString(SQLDATEFORMAT(False)) & "' " & _
+                "a.actype=a1.code and a.openingdate between '" & pAcOpenFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pAcOpenToDate.ToString(SQLDATEFORMAT(False)) & "' " & _
                 "group by b.acno,a.acno,a.name,c.NotRate,a1.amountperunit,a1.currencyforamtperunit )b1,currency c " & _
                 "Where b1.currencyforamtperunit = c.Code and b1.acno not in (select acno from lotterygeneration where fromdate='" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and todate='" & pToDate.ToString(SQLDATEFORMAT(False)) & "') order by b1.acno"
             Else
@@ -436,10 +435,9 @@ Public Class dBalances
                 "From ( " & _
                 "select a.acno,a.name, clbal=isnull(case when min(b.trndate)='" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' then min(b.closingbalance) else " & _
                 "case when min(b.openingbalance)<min(b.closingbalance) then min(b.openingbalance) else min(b.closingbalance) end end,min(a.openingbalance)), " & _
-                "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a LEFT OUTER JOIN balances b ON a.acno=b.acno,currency c,accounttype a1 where a.acno between " & pFromAcNo & " and " & pToAcNo & " and IsNull(a.status,0)<>9 and " & _
+                "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a LEFT OUTER JOIN balances b ON a.acno=b.acno and b.trndate between '" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pToDate.ToString(SQLDATEFORMAT(False)) & "',currency c,accounttype a1 where a.acno between " & pFromAcNo & " and " & pToAcNo & " and IsNull(a.status,0)<>9 and " & _
                 "(a.authorised=0 or a.authorised is null) and a.currencycode=c.code and a.currencycode=a1.currencycode and " & _
-                "a.actype=a1.code and a.openingdate between '" & pAcOpenFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pAcOpenToDate.ToString(SQLDATEFORMAT(False)) & "' and " & _
-                "b.trndate between '" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pToDate.ToString(SQLDATEFORMAT(False)) & "' " & _
+                "a.actype=a1.code and a.openingdate between '" & pAcOpenFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & pAcOpenToDate.ToString(SQLDATEFORMAT(False)) & "' " & _
                 "group by b.acno,a.acno,a.name,c.NotRate,a1.amountperunit,a1.currencyforamtperunit )b1,currency c " & _
                 "Where b1.currencyforamtperunit = c.Code and b1.acno not in (select acno from lotterygeneration where fromdate='" & pFromDate.ToString(SQLDATEFORMAT(False)) & "' and todate='" & pToDate.ToString(SQLDATEFORMAT(False)) & "') order by b1.acno"
             End If
