@@ -114,9 +114,9 @@ Public Class dBankCreditLine
                             " a.Purpose1From, a.Purpose2From, a.Purpose3From, a.Purpose1To, a.Purpose2To, a.Purpose3To, " & _
                             " a.Scheme1From,a.Scheme2From,a.Scheme3From,a.Scheme1To,a.Scheme2To,a.Scheme3To," & _
                             " a.Industry1From , a.Industry2From, a.Industry3From, a.Industry1To, a.Industry2To, " & _
-                            " a.Industry3To,a.currencycode , cast(Purpose1From as varchar(10)) || cast(Purpose1To as varchar(10)) as Activity, " & _
-                            " cast(Scheme1From as varchar(10)) || cast(Scheme1To as varchar(10)) as Scheme, " & _
-                            " cast(Industry1From as varchar(10)) || cast(Industry1To as varchar(10)) as Industry  from BankCreditLine a where a.Status <> 9 "
+                            " a.Industry3To,a.currencycode , cast(Purpose1From as varchar(10)) || '-' || cast(Purpose1To as varchar(10)) as Activity, " & _
+                            " cast(Scheme1From as varchar(10)) || '-' || cast(Scheme1To as varchar(10)) as Scheme, " & _
+                            " cast(Industry1From as varchar(10)) || '-' || cast(Industry1To as varchar(10)) as Industry  from BankCreditLine a where a.Status <> 9 "
 
             End If
             Return OpenDataTable(strQuery, TableName)
