@@ -154,6 +154,7 @@ Public Class dBankMaster : Inherits DataCommon
             End If
             GetErrorlogList = OpenDataTableForErrorLog(sSQL)
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetErrorlogList", gModuleName)
 
         End Try
     End Function
@@ -176,6 +177,7 @@ Public Class dBankMaster : Inherits DataCommon
                 strSQL.Append("Insert Into BALANCEPHOTOSIGNACCESS(BranchCode,acno,FunctionID,SubFunctionId,AccessDate,AccessTime,UserID,TerminalID,Status,ClientIP,MacAuto,AppServerName) Values (" & intBranchCode & "," & dblAcno & "," & intFunctionID & "," & intSubFunctionID & ",'" & GetDateStringForSQL(pWorkingdate) & "', '" & Now.ToString("dd/MMM/yyyy") & " " & TimeOfDay.ToString("HH:mm:ss") & "'," & intUserId & "," & pEntryNode & ",0,'" & pClientIP.Replace("'", "''") & "',  " & pMacAuto & ",'" & pAppServerName.Replace("'", "''") & "')")
             End If
             ExecuteQuery(strSQL.ToString, , 180)
+            AddIntoBALANCEPHOTOSIGNACCESS = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AddIntoBALANCEPHOTOSIGNACCESS", gModuleName)
         End Try
