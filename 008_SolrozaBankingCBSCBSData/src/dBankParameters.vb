@@ -23,10 +23,10 @@ Public Class dBankParameters
             Else
                 sSQL = sQuery
             End If
-            ' On Oracle the query is always rebuilt from the default select, so a query passed in
-            ' sQuery is not used there. rowNum < 2 limits the result to one row, as TOP 1 does on
+            ' On Oracle the default select is rebuilt when no query is passed in sQuery.
+            ' rowNum < 2 limits the result to one row, as TOP 1 does on
             ' SQL Server.
-            If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
+            If IsNothing(sQuery) AndAlso DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 sSQL = dbHelper.GetSelectQuery(TableName) & " where rowNum < 2"
             End If
             Return Me.OpenDataTable(sSQL, TableName)
@@ -460,7 +460,7 @@ Public Class dBankParameters
             Dim obj As Object
             Dim sqlstr As String
             Try
-                sqlstr = "select isnull(max(auto),0) +1  from Processtime"
+                sqlstr = "select " & GetIsNullForSQL() & "(max(auto),0) +1  from Processtime"
                 obj = ExecuteScalar(sqlstr)
                 If Not IsDBNull(obj) AndAlso Not IsNothing(obj) Then
                     lngAuto = CLng(obj)
