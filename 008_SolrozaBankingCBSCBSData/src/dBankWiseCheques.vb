@@ -30,12 +30,14 @@ Public Class dBankWiseCheques
             Dim lgAuto As Integer
             Dim myRow As DataRow
 
-            ' Every row in dt gets a fresh Auto whatever its RowState, numbered on from
-            ' GetNextAutoNo. For example, if the next number is 50, three rows get 50, 51 and 52.
+            ' Every added row in dt gets a fresh Auto, numbered on from GetNextAutoNo. For
+            ' example, if the next number is 50, three added rows get 50, 51 and 52.
             lgAuto = GetNextAutoNo(TableName)
             For Each myRow In dt.Rows
-                myRow.Item("Auto") = lgAuto
-                lgAuto = lgAuto + 1
+                If myRow.RowState = DataRowState.Added Then
+                    myRow.Item("Auto") = lgAuto
+                    lgAuto = lgAuto + 1
+                End If
             Next
             Return UpdateDataTable(dt)
         Catch Ex As Exception
