@@ -101,7 +101,9 @@ Public Class dBillCollection : Inherits DataCommon
             ' takes the working date, not the clock time.
             sSQL = "Update BillCollection Set Authorised=1, Supervisor = '" & pSpr & "', " & _
                                     "AuthoriseTime = '" & GetDateStringForSQL(pWorkingDate, False) & "' " & _
-                                    "Where " & GetIsNullForSQL() & "(Operator,0) <> " & pSpr & " "
+                                    "Where " & GetIsNullForSQL() & "(Operator,0) <> " & pSpr & " And " & _
+                                    GetIsNullForSQL() & "(Authorised,0) = 0 And " & _
+                                    GetIsNullForSQL() & "(Status,0) <> 9 "
             If pStDate <> #12:00:00 AM# AndAlso IsDate(pStDate) Then
                 sSQL = sSQL & " And Entrydate >= '" & GetDateStringForSQL(pStDate, False) & "' "
 
@@ -125,7 +127,9 @@ Public Class dBillCollection : Inherits DataCommon
         Try
             sSQL = "Update BillCollection Set Authorised=0, Status = 9, Supervisor = '" & pSpr & "', " & _
                                     "AuthoriseTime = '" & GetDateStringForSQL(pWorkingDate, False) & "' " & _
-                                    "Where " & GetIsNullForSQL() & "(Operator,0) <> " & pSpr & " "
+                                    "Where " & GetIsNullForSQL() & "(Operator,0) <> " & pSpr & " And " & _
+                                    GetIsNullForSQL() & "(Authorised,0) = 0 And " & _
+                                    GetIsNullForSQL() & "(Status,0) <> 9 "
             If pStDate <> #12:00:00 AM# AndAlso IsDate(pStDate) Then
                 sSQL = sSQL & " And Entrydate >= '" & GetDateStringForSQL(pStDate, False) & "' "
 
