@@ -167,6 +167,8 @@ Public Class dBillsLimit
                 strSQL = " Update BillsLimit a set( BranchCode, Acno , limittype , sanctionlimit, usedlimit , sanctiondate , renewaldate, supervisor , operator , isauthorised , Status) "
 
                 strSQL = strSQL & "  = (select b.Branchcode,b.Acno,b.limittype,b.sanctionlimit, b.usedlimit,b.sanctiondate,b.renewaldate,b.supervisor,b.operator,b.isauthorised,b.Status from BillsLimitHistory b where b.acno = " & pAcno & " and b.LimitType = " & pLimitType & " and b.branchcode = " & pBranchCode & " and nvl(b.status,0) <> 9 and " & " a.acno = b.acno and " & " a.limittype = b.limittype and a.branchcode = b.branchcode ) "
+
+                strSQL = strSQL & " where exists (select 1 from BillsLimitHistory b where b.acno = " & pAcno & " and b.LimitType = " & pLimitType & " and b.branchcode = " & pBranchCode & " and nvl(b.status,0) <> 9 and a.acno = b.acno and a.limittype = b.limittype and a.branchcode = b.branchcode) "
             End If
             ExecuteQuery(strSQL)
 
