@@ -163,13 +163,14 @@ Public Class dBrGradeAcTypeCharges
 				rw("PLAcNo") = r3.Item("PLAcNo")
 				rw("Frequency") = r3.Item("Frequency")
 				rw("ChargesNo") = r3.Item("ChargesNo")
-				rw("BranchGrade") = r3.Item("BranchGrade")
-				rw("AcType") = r3.Item("AcType")
+				rw("BranchGrade") = pToBrGrade
+				rw("AcType") = pToAcType
+				rw("CurrencyCode") = pToCurrency
 				rsNew.Rows.Add(rw)
 				rw = Nothing
 			Next r3
 			
-			InsertUpdateRecord(rsOld)
+			InsertUpdateRecord(rsNew)
 			
 			CopyEntries = True
 			
