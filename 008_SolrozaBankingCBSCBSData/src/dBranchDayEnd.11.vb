@@ -36,8 +36,9 @@ Partial Public Class dBranchDayEnd
             Else
                 ' On Oracle these are ordinary tables shared by all sessions, so the Finally
                 ' block must drop them even when a step fails.
-                tblDayTrans = "CB1" + Now.ToString("ddMMyyhhmmss")
-                tblDayTrans2 = "CB2" + Now.ToString("ddMMyyhhmmss")
+                Dim vTblSuffix As String = System.Guid.NewGuid().ToString("N").Substring(0, 20).ToUpper()
+                tblDayTrans = "CB1" + vTblSuffix
+                tblDayTrans2 = "CB2" + vTblSuffix
             End If
 
             rsDayTrans2 = New DataTable
