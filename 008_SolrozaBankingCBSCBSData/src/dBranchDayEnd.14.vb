@@ -63,14 +63,15 @@ Partial Public Class dBranchDayEnd
                     ' On SQL Server the # prefix makes these local temporary tables, visible only
                     ' to the session that created them. The ExecuteQuery calls below and
                     ' OpenDataTable at the end must therefore run on the same connection. On
-                    ' Oracle they are ordinary tables named tmp1SNAP0 and tmp2SNAP0, shared by
-                    ' every session, and must be dropped explicitly.
+                    ' Oracle they are ordinary tables whose names carry a suffix unique to this
+                    ' call, and must be dropped explicitly.
                     If DBType = DataBaseTypeEnum.SqlServer Then
                         Temp1Table = "#tmp1SNAP" & RepType
                         Temp2Table = "#tmp2SNAP" & RepType
                     Else
-                        Temp1Table = "tmp1SNAP" & RepType
-                        Temp2Table = "tmp2SNAP" & RepType
+                        Dim sSuffix As String = System.Guid.NewGuid().ToString("N").Substring(0, 20)
+                        Temp1Table = "tmp1SNAP" & RepType & sSuffix
+                        Temp2Table = "tmp2SNAP" & RepType & sSuffix
                     End If
 
                     ' Any copy left from an earlier run is dropped first, since the CREATE TABLE
@@ -85,12 +86,12 @@ Partial Public Class dBranchDayEnd
 
                         ' Report type 1 puts rows with crdr 1 into the first work table. For a
                         ' fund transfer (fundstrf = 1) the account shown is the counter leg's: the
-                        ' row in the same batch and date, posted under mBranchCode, whose crdr is
+                        ' row in the same batch and date, posted under the same transaction code, whose crdr is
                         ' 3 when this row's crdr is 1 and 6 otherwise. When several rows match,
                         ' rownum < 2 keeps one of them. When none matches, acno is NULL and the
                         ' rejoin on Acno in the final query drops the row.
                         SQLStr1 = "Create Table " & Temp1Table & " AS Select 1 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = " & mBranchCode & " and d.authorised=1 and nvl(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and nvl(d.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate and rownum < 2)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -110,7 +111,7 @@ Partial Public Class dBranchDayEnd
                         ' This builds the same rows as the Oracle statement. SELECT INTO creates
                         ' the # table, and TOP 1 takes the place of rownum < 2.
                         SQLStr1 = "Select 1 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = " & mBranchCode & " and d.authorised=1 and IsNull(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and IsNull(d.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -129,7 +130,7 @@ Partial Public Class dBranchDayEnd
 
                         ' Report type 2 is built the same way, from rows with crdr 4.
                         SQLStr1 = "Create Table " & Temp2Table & " AS Select 2 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = " & mBranchCode & " and d.authorised=1 and nvl(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and nvl(d.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate and rownum < 2)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -145,7 +146,7 @@ Partial Public Class dBranchDayEnd
                     Else
 
                         SQLStr1 = "Select 2 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = " & mBranchCode & " and d.authorised=1 and IsNull(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and IsNull(d.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -392,12 +393,12 @@ Partial Public Class dBranchDayEnd
 
                 Case 2
                     If mFromBranch <> 0 And mToBranch <> 0 Then
-                        sBranch = " and  d.BranchCode between  " & mFromBranch & " and " & mToBranch & ""
+                        sBranch = " and  b.BranchCode between  " & mFromBranch & " and " & mToBranch & ""
                     Else
                         If mBranchCode <> 9999 Then
-                            sBranch = " and  d.BranchCode = " & mBranchCode & ""
+                            sBranch = " and  b.BranchCode = " & mBranchCode & ""
                         Else
-                            sBranch = " and  d.BranchCode = d.BranchCode "
+                            sBranch = " and  b.BranchCode = b.BranchCode "
                         End If
                     End If
 
@@ -412,7 +413,7 @@ Partial Public Class dBranchDayEnd
                             SQLStr = " select b.branchcode, a.acno, at.code, a.name, b.openingbalance, b.closingbalance, b.closingbalance - b.openingbalance as differance " _
                                    & " from  branchglpl b, accounts a, accounttype at " _
                                    & " where b.acno = a.acno and a.acno = at.glaccountnumber " _
-                                   & " and at.basetype <> 1 " _
+                                   & " and at.basetype <> 1 " & sBranch & " " _
                                    & " order by b.branchcode, at.code "
 
                         Else
@@ -420,7 +421,7 @@ Partial Public Class dBranchDayEnd
                             SQLStr = " select b.branchcode, a.acno, at.code, a.name, b.openingbalance, b.closingbalance, b.closingbalance - b.openingbalance as differance " _
                                    & " from  branchglpl b, accounts a, accounttype at " _
                                    & " where b.acno = a.acno and a.acno = at.glaccountnumber " _
-                                   & " and at.basetype <> 1 " _
+                                   & " and at.basetype <> 1 " & sBranch & " " _
                                    & " order by b.branchcode, at.code "
                         End If
                     Else
@@ -429,14 +430,14 @@ Partial Public Class dBranchDayEnd
                             SQLStr = " select b.branchcode, a.acno, at.code, a.name, b.openingbalance, b.closingbalance, b.closingbalance - b.openingbalance as differance " _
                                    & " from  balances b, accounts a, accounttype at " _
                                    & " where b.acno = a.acno and a.acno = at.glaccountnumber " _
-                                   & " and at.basetype <> 1 and b.trndate ='" & CDate(FDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and b.BranchCode <> " & 9999 & " order by b.branchcode, at.code "
+                                   & " and at.basetype <> 1 and b.trndate ='" & CDate(FDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and b.BranchCode <> " & 9999 & sBranch & " order by b.branchcode, at.code "
 
                         Else
 
                             SQLStr = " select b.branchcode, a.acno, at.code, a.name, b.openingbalance, b.closingbalance, b.closingbalance - b.openingbalance as differance " _
                                    & " from  balances b, accounts a, accounttype at " _
                                    & " where b.acno = a.acno and a.acno = at.glaccountnumber " _
-                                   & " and at.basetype <> 1 and b.trndate ='" & CDate(FDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and b.BranchCode <> " & 9999 & " order by b.branchcode, at.code "
+                                   & " and at.basetype <> 1 and b.trndate ='" & CDate(FDate).ToString(SQLDATEFORMAT(False), usCulture) & "' and b.BranchCode <> " & 9999 & sBranch & " order by b.branchcode, at.code "
                         End If
                     End If
 
