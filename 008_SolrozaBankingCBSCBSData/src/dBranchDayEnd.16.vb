@@ -21,8 +21,8 @@ Partial Public Class dBranchDayEnd
         Dim svar, svar34, svar7B, svar7C As String
         Dim rsCurMgrData As DataTable
         Dim dtCurr As DateTime
-        Dim curEurToUSD As Double
-        Dim dtPrev As Object
+        Dim curEurToUSD As String
+        Dim dtPrev As Object = DateAdd("d", -1, pTrnDate)
         Dim sSql As String
         Dim tbl As DataTable
         Dim curData As String
@@ -38,7 +38,7 @@ Partial Public Class dBranchDayEnd
             If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
                 svar = "#tmpMGRData"
             Else
-                svar = "tmpMGRData"
+                svar = "tmpMGRData" & Guid.NewGuid().ToString("N").Substring(0, 8)
             End If
 
             ''** Check for Current WorkingDate
@@ -104,7 +104,7 @@ Partial Public Class dBranchDayEnd
                     ' This is the reporting currency's notrate. A missing row, a NULL rate or a
                     ' Nothing table leave it at 1. Conversions then reduce to amount * account
                     ' notrate. The value is pasted into the SQL text as a number.
-                    curEurToUSD = IIf(IsDBNull(tbl.Rows(0)(0)), 1, tbl.Rows(0)(0))
+                    curEurToUSD = CDbl(IIf(IsDBNull(tbl.Rows(0)(0)), 1, tbl.Rows(0)(0))).ToString(usCulture)
                 Else
                     curEurToUSD = 1
                 End If
@@ -155,11 +155,11 @@ Partial Public Class dBranchDayEnd
                 DropTableExist(svar34, False)
                 ' SQL Server also unions in branch GL rows for account type code 1 that are mapped
                 ' under ManagerReportMapping code 1 and have a non-zero closing balance. The
-                ' Replace swaps a.clearbalance for g.closingbalance because this half has no
-                ' accountMaster alias a.
+                ' Replace calls swap a.clearbalance for g.closingbalance and a.acno for ac.acno
+                ' because this half has no accountMaster alias a.
                 sSql = "select ab.* into " & svar34 & " From  ( " & "select ac.branchCode, B.Name as BranchName, ac.currencyCode," & curData & " from accounts ac,accountMaster a,accounttype at, BranchMaster B Where ac.acno=a.acno and ac.actype=at.code and ac.currencycode=at.currencycode and ac.branchcode = b.code and a.clearbalance > 0 And (ac.Status <> 9 or (ac.status = 9 and ac.closingdate < '" & GetDateStringForSQL(pTrnDate, False) & "'))  and ac.basetype in (2,3,4) and isnull(at.ExcludeFromMgrDayEndRpt,0)=0 and ac.actype not in (select npaactype from accounttype where npaactype <> 0 and npaactype is not null)" & _
                 " Union " & _
-                " select g.branchCode, B.Name as BranchName, ac.currencyCode," & curData.Replace("a.clearbalance", "g.closingbalance") & " from accounts ac,branchglpl g,accounttype at, BranchMaster B, ManagerReportMapping MRM  Where ac.acno=g.acno and ac.actype=at.code and ac.currencycode=at.currencycode and ac.branchcode = b.code and g.closingbalance <> 0 And (ac.Status <> 9 or (ac.status = 9 and ac.closingdate < '" & GetDateStringForSQL(pTrnDate, False) & "'))  and at.basetype = 1 and at.code = 1 and MRM.AcNo = ac.acno and MRM.code = 1  " & _
+                " select g.branchCode, B.Name as BranchName, ac.currencyCode," & curData.Replace("a.clearbalance", "g.closingbalance").Replace("=a.acno", "=ac.acno") & " from accounts ac,branchglpl g,accounttype at, BranchMaster B, ManagerReportMapping MRM  Where ac.acno=g.acno and ac.actype=at.code and ac.currencycode=at.currencycode and ac.branchcode = b.code and g.closingbalance <> 0 And (ac.Status <> 9 or (ac.status = 9 and ac.closingdate < '" & GetDateStringForSQL(pTrnDate, False) & "'))  and at.basetype = 1 and at.code = 1 and MRM.AcNo = ac.acno and MRM.code = 1  " & _
                 ") ab"
                 ExecuteQuery(sSql, False, 180)
             End If
@@ -245,8 +245,9 @@ Partial Public Class dBranchDayEnd
             End If
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' svar34 now names a second table. The Finally block drops only the name it holds
-                ' at exit.
+                ' svar34 now names a second table, so the first one is dropped before the name
+                ' moves on. The Finally block drops only the name it holds at exit.
+                DropTableExist(svar34, True)
                 svar34 = svar & "34"
                 DropTableExist(svar34, True)
 
@@ -401,6 +402,7 @@ Partial Public Class dBranchDayEnd
             End If
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                DropTableExist(svar34, True)
                 svar34 = svar & "7A"
                 DropTableExist(svar34, True)
                 ' 7A is the account-type code 2 GL account in each branch, with its BranchGLPL
@@ -425,6 +427,7 @@ Partial Public Class dBranchDayEnd
             End If
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                DropTableExist(svar7B, True)
                 svar7B = svar & "7B"
                 DropTableExist(svar7B, True)
                 sSql = "Create Table " & svar7B & " AS " & _
@@ -584,6 +587,7 @@ Partial Public Class dBranchDayEnd
                 ' Selection uses the live accountMaster balance (a.clearbalance < 0), while the
                 ' stored figure is the dated balance. For a past date, a row can therefore hold a
                 ' non-negative value.
+                DropTableExist(svar34, True)
                 svar34 = svar & "Pty"
                 DropTableExist(svar34, True)
 
@@ -630,9 +634,8 @@ Partial Public Class dBranchDayEnd
             End If
 
             If pTrnDate < dtCurr Then
-                ' dtPrev is the calendar day before pTrnDate, not the previous working day. On the
-                ' live path it is never set, and CType(Nothing, DateTime) below then yields
-                ' DateTime.MinValue.
+                ' dtPrev is the calendar day before pTrnDate, not the previous working day. It is
+                ' also set at its declaration, so the live path uses the same day.
                 dtPrev = DateAdd("d", -1, pTrnDate)
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
