@@ -76,9 +76,13 @@ Partial Public Class dBranchDayEnd
                     CType(.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("txtUserID"), TextObject).Text = userid + "/" & terminalid
                     CType(.Areas("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & workingdate
                 End With
+                aReport.m_Report.OpenSubreport("MngDayEnd5GrBalance.rpt").Database.Tables(0).SetDataSource(dt)
+                aReport.m_Report.OpenSubreport("MngDayEnd6CrRecvGrp.rpt").Database.Tables(0).SetDataSource(dt2)
+            Else
+                blndata = False
+                GetManagerGrpBalData = Nothing
+                Exit Function
             End If
-            aReport.m_Report.OpenSubreport("MngDayEnd5GrBalance.rpt").Database.Tables(0).SetDataSource(dt)
-            aReport.m_Report.OpenSubreport("MngDayEnd6CrRecvGrp.rpt").Database.Tables(0).SetDataSource(dt2)
 
             blndata = True
             GetManagerGrpBalData = aReport.m_Report
@@ -95,9 +99,9 @@ Partial Public Class dBranchDayEnd
         Dim tmpbranchglpl As String
         Try
             Randomize()
-            ' Rnd() is in [0,1), so this yields a suffix from 1 to 100; for example Rnd() = 0.374
-            ' gives Int(37.4 + 1) = 38, so the table is "PLINIT38".
-            tmpbranchglpl = "PLINIT" & CInt(Int((100 * Rnd()) + 1))
+            ' The suffix is the first 20 hex digits of a new GUID, so each call works on its own
+            ' table, for example "PLINIT" followed by 20 hex digits.
+            tmpbranchglpl = "PLINIT" & System.Guid.NewGuid().ToString("N").Substring(0, 20)
             ' A leftover table with the same name is dropped first, because both the CREATE TABLE
             ' AS SELECT and the SELECT INTO below fail if the table already exists.
             DropTableExist(tmpbranchglpl, True)
