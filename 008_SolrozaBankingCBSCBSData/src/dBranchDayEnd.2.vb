@@ -219,7 +219,7 @@ Partial Public Class dBranchDayEnd
             End If
 
             '''' Customer Document Received Entries
-            If (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "VALVATIA" Then
+            If (ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "VALVATIA" AndAlso Not (getBankNature() = BankNatureEnum.ZENTAVIA Or getBankNature() = BankNatureEnum.NAMASTE Or getBankNature() = BankNatureEnum.JPSF) Then
                 ' The & "" on BankShortName turns a missing app setting into an empty string, so
                 ' ToUpper cannot fail on Nothing.
                 Dim SqlStr As String = ""
@@ -237,8 +237,8 @@ Partial Public Class dBranchDayEnd
                 If TotUnAutho > 0 Then UnAuthoInstMsg = UnAuthoInstMsg & TotUnAutho & " Customer Document Received^" & "1002" & "|"
             End If
             ' Customer Document Received is also counted in the VALVATIA block above with the same
-            ' query. If BankShortName is VALVATIA and the nature is one of these three, code 1002
-            ' appears twice with the same count.
+            ' query. That block is skipped for these three natures, so code 1002 is listed only
+            ' once.
             If getBankNature() = BankNatureEnum.ZENTAVIA Or getBankNature() = BankNatureEnum.NAMASTE Or getBankNature() = BankNatureEnum.JPSF Then
                 Dim objSqlStr As String = ""
                 Dim objTotalUnAutho As Object
