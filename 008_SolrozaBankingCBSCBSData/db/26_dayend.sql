@@ -506,7 +506,7 @@ CREATE TABLE MWBReportHistory (
   AFATotalBal money,
   AFAConvTotalBal money,
   USDOPBal money,
-  DrUSD int,
+  DrUSD money,
   CrUSD money,
   USDTotalBal money,
   TrnDate datetime
@@ -519,7 +519,7 @@ CREATE TABLE MWBReportSPLHistory (
   USDAc int,
   OPBal money,
   OpBalConv money,
-  DrAFA int,
+  DrAFA money,
   CrAFA money,
   AFATotalBal money,
   AFAConvTotalBal money,

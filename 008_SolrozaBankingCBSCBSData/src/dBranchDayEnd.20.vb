@@ -81,7 +81,7 @@ Partial Public Class dBranchDayEnd
             stsql.Append(" update MWBReport Set AFAConvTotalBal = (AFATotalBal/a.NotRate),OpBalConv = (OpBal/a.NotRate) from (" & currentNPR & ") a ; ")
 
             stsql.Append(" Alter Table MWBReport Add " & _
-                            "USDOPbal Money , DrUSD int , CrUSD   Money  , USDTotalBal money;")
+                            "USDOPbal Money , DrUSD Money , CrUSD   Money  , USDTotalBal money;")
             stsql.Append(" Update MWBReport Set USDOpbal  = B.Opbal " & _
                          "From MWBReport m ,(select branchcode , sum(openingbalance) as opbal from Accounts " & _
                          "Where openingdate <'" & stDate & "' and Actype in(111) and Currencycode ='USD' and isnull(authorised,0)=0 " & _
@@ -118,7 +118,7 @@ Partial Public Class dBranchDayEnd
                         "From MWBReportSPL m ,(select branchcode , sum(openingbalance) as opbal from Accounts " & _
                         "Where openingdate <'" & stDate & "' and Actype in(110) and Currencycode ='AFN' and isnull(authorised,0)=0 " & _
                         "group by branchcode) b where m.branchcode = b.branchcode;")
-            stsql.Append(" Alter Table MWBReportSPL Add DrAFA int , CrAFA   Money  , AFATotalBal money,AFAConvTotalBal money;")
+            stsql.Append(" Alter Table MWBReportSPL Add DrAFA Money , CrAFA   Money  , AFATotalBal money,AFAConvTotalBal money;")
             stsql.Append(" Update MWBReportSPL Set DrAFA = b.DrBal " & _
                         "From MWBReportSPL m , (Select branchcode , Sum(Amount) as DrBal from DailyTransactions " & _
                         "Where Actype in(110) and crdr > 3 and Status = 0 and authorised = 1 group by branchcode) b where m.branchcode = b.branchcode;")
