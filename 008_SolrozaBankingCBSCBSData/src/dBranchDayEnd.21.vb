@@ -62,6 +62,7 @@ Partial Public Class dBranchDayEnd
                 sbDABBal.Append(" and bg.branchcode<>9999 and bg.trndate='" & GetDateStringForSQL(pRepDate, False) & "' ")
                 sbAxisBal.Append(" and bg.branchcode<>9999 and bg.trndate='" & GetDateStringForSQL(pRepDate, False) & "' ")
                 sbAktifBal.Append(" and bg.branchcode<>9999 and bg.trndate='" & GetDateStringForSQL(pRepDate, False) & "' ")
+                sbNostroBal.Append(" and bg.branchcode<>9999 and bg.trndate='" & GetDateStringForSQL(pRepDate, False) & "' ")
             End If
 
             If mBranchCode <> 0 And mBranchCode <> 9999 Then
@@ -70,6 +71,7 @@ Partial Public Class dBranchDayEnd
                 sbDABBal.Append(" and bm.code=" & mBranchCode)
                 sbAxisBal.Append(" and bm.code=" & mBranchCode)
                 sbAktifBal.Append(" and bm.code=" & mBranchCode)
+                sbNostroBal.Append(" and bm.code=" & mBranchCode)
             End If
             sb.Append(" order by bm.code, at.CurrencyCode ")
             sbCashBal.Append(" order by bm.code, at.CurrencyCode  ")
@@ -157,7 +159,7 @@ Partial Public Class dBranchDayEnd
                 End Try
                 Try
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = ""
-                    DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Branch Wise DAB And Cash On Hand Report As On " & WorkingDate.ToString("dd/MMM/yyyy")
+                    DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Branch Wise DAB And Cash On Hand Report As On " & pRepDate.ToString("dd/MMM/yyyy")
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtWorkingDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = WorkingDate.ToString("dd/MMM/yyyy")
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & UserId & " / " & TerminalId
                 Catch ex As Exception
@@ -271,7 +273,7 @@ Partial Public Class dBranchDayEnd
                     BankName = header.ClientName1 + header.State + header.City + header.ClientName2
                     cls.m_Report.Database.Tables(0).SetDataSource(dtRptDet)
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = BankName
-                    DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Daily Deposit Position Of Bank As On " & WorkingDate.ToString("dd/MMM/yyyy") & " , Branch Code " & branchCode
+                    DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtRptTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Daily Deposit Position Of Bank As On " & trnDate.ToString("dd/MMM/yyyy") & " , Branch Code " & branchCode
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtWorkingDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = WorkingDate.ToString("dd/MMM/yyyy")
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & UserId & " / " & TerminalId
                 Catch ex As Exception
@@ -327,7 +329,7 @@ Partial Public Class dBranchDayEnd
                     & "And StatementFrequency > 0 And BaseType > 1 And " & GetIsNullForSQL() & "(Status,0) <> 9 " _
                     & "And NextStmtDate <= '" & pWorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "')"
                 ExecuteQuery(sql, True, 180)
-                Exit Function
+                Return True
             End If
             If DBType = DataBaseTypeEnum.Oracle Then
                 sql = "Delete TodayStmtPrnAcs where substr(acno,0,4) = " & pBranchCode
@@ -342,6 +344,7 @@ Partial Public Class dBranchDayEnd
                 & "And NextStmtDate <= '" & pWorkingDate.ToString(SQLDATEFORMAT(False), usCulture) & "' " _
                 & "and BranchCode = " & pBranchCode
             ExecuteQuery(sql, True, 180)
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTodayStmtPrnAcsForMHC", gModuleName, True)
