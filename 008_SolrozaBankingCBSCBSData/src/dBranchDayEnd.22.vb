@@ -149,14 +149,14 @@ Partial Public Class dBranchDayEnd
             Dr = DtFinal.NewRow
             Dr.Item("SrNo") = 3
             Dr.Item("Particulars") = "3. TOTAL"
-            ' Row 3 is row 1 minus row 2 in each column. Rows are read by index, so rows 1 and 2
+            ' Row 3 is row 1 plus row 2 in each column. Rows are read by index, so rows 1 and 2
             ' must be added first and in this order.
-            Dr.Item("CATOTALACNO") = Val(DtFinal.Rows(0).Item("CATOTALACNO") & "") - Val(DtFinal.Rows(1).Item("CATOTALACNO") & "")
-            Dr.Item("CAOUTBAL") = Val(DtFinal.Rows(0).Item("CAOUTBAL") & "") - Val(DtFinal.Rows(1).Item("CAOUTBAL") & "")
-            Dr.Item("SATOTALACNO") = Val(DtFinal.Rows(0).Item("SATOTALACNO") & "") - Val(DtFinal.Rows(1).Item("SATOTALACNO") & "")
-            Dr.Item("SAOUTBAL") = Val(DtFinal.Rows(0).Item("SAOUTBAL") & "") - Val(DtFinal.Rows(1).Item("SAOUTBAL") & "")
-            Dr.Item("FDTOTALACNO") = Val(DtFinal.Rows(0).Item("FDTOTALACNO") & "") - Val(DtFinal.Rows(1).Item("FDTOTALACNO") & "")
-            Dr.Item("FDOUTBAL") = Val(DtFinal.Rows(0).Item("FDOUTBAL") & "") - Val(DtFinal.Rows(1).Item("FDOUTBAL") & "")
+            Dr.Item("CATOTALACNO") = Val(DtFinal.Rows(0).Item("CATOTALACNO") & "") + Val(DtFinal.Rows(1).Item("CATOTALACNO") & "")
+            Dr.Item("CAOUTBAL") = Val(DtFinal.Rows(0).Item("CAOUTBAL") & "") + Val(DtFinal.Rows(1).Item("CAOUTBAL") & "")
+            Dr.Item("SATOTALACNO") = Val(DtFinal.Rows(0).Item("SATOTALACNO") & "") + Val(DtFinal.Rows(1).Item("SATOTALACNO") & "")
+            Dr.Item("SAOUTBAL") = Val(DtFinal.Rows(0).Item("SAOUTBAL") & "") + Val(DtFinal.Rows(1).Item("SAOUTBAL") & "")
+            Dr.Item("FDTOTALACNO") = Val(DtFinal.Rows(0).Item("FDTOTALACNO") & "") + Val(DtFinal.Rows(1).Item("FDTOTALACNO") & "")
+            Dr.Item("FDOUTBAL") = Val(DtFinal.Rows(0).Item("FDOUTBAL") & "") + Val(DtFinal.Rows(1).Item("FDOUTBAL") & "")
             DtFinal.Rows.Add(Dr)
             ' From here the window is the reporting year itself. For 31 Mar 2024, strFromDate is
             ' 31 Mar 2023 and activity is read from 1 Apr 2023 to 31 Mar 2024.
@@ -217,7 +217,7 @@ Partial Public Class dBranchDayEnd
             ' Each account's balance comes from its closing balance on strLastDate. If there is
             ' none, it comes from the first later balance row. Failing both, it falls back to the
             ' amount carried in strAllTbl.
-            sSql.Append(" select basetype,acno,sum(openingbalance) clearbalance from ( select c.basetype,m.acno,  ")
+            sSql.Append(" select basetype,acno,sum(openingbalance) clearbalance from ( select distinct c.basetype,m.acno,  ")
             sSql.Append(" isnull((select top 1 closingbalance from " & strBalTable & " b where b.acno=c.acno and b.trndate='" & strLastDate & "' ), ")
             sSql.Append(" isnull((select top 1 openingbalance from " & strBalTable & " b where b.trndate>'" & strLastDate & "' ")
             sSql.Append(" and b.acno = c.acno order by b.trndate),isnull(c.clearbalance,0))) as openingbalance  ")
