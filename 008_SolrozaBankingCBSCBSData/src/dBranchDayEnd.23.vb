@@ -130,7 +130,7 @@ Partial Public Class dBranchDayEnd
                 If mIsNewIOBClearing = 1 Then
                     'For New IOB function to get the latest or last instrument details of inward clearing
                     sRQ = "Update " & newIOBTable & " d set (amount,particulars,chequenumber,chequedate)= (Select csSum.ClgBal,null,null,null" _
-                    & " from " & newIOBTable & " d, (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto," _
+                    & " from (select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto," _
                     & "Sum(c.Amount) as ClgBal from clearingslipbooking c," & newIOBTable & " d2 where  c.acno=d2.acno and c.Dailytrndate = d2.Trndate" _
                     & " And c.dailyauto = d2.auto and c.branchcode=d2.branchcode  group by c.BatchAuto,c.Acno,c.Dailytrndate) csSum" _
                     & " where csSum.acno=d.acno and csSum.Dailytrndate = d.Trndate And csSum.dailyauto = d.auto)" _
@@ -144,7 +144,7 @@ Partial Public Class dBranchDayEnd
                     Me.ExecuteQuery(sRQ, True, 180)
 
                     'Clearing entries bounced on a future date have auto instead of dailyauto in branchglpl, which creates issues in the clearing closing process
-                    sRQ = "Update " & newIOBTable & " d set d.status=(select 1 from " & newIOBTable & "  d, clearingslipbooking cs " _
+                    sRQ = "Update " & newIOBTable & " d set d.status=(select 1 from clearingslipbooking cs " _
                     & " where d.auto = cs.dailyauto and cs.acno = d.acno and cs.dailytrndate = d.trndate and cs.branchcode=d.branchcode  " _
                     & " and cs.dailyauto not in (select MAX(cs1.dailyauto) from clearingslipbooking cs1 where cs.DailyTrnDate=cs1.DailyTrnDate" _
                     & " and cs.BranchCode=cs1.BranchCode and cs.BatchAuto=cs1.BatchAuto))  where d.auto in  " _
