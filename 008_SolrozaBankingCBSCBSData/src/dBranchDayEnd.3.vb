@@ -486,7 +486,7 @@ Partial Public Class dBranchDayEnd
                 ' ind 2 holds the debit sums for crdr 4, 5 and 6, with opcash fixed at 0. Interest
                 ' vouchers are excluded only from the cash columns. A null fritransindicator is
                 ' treated as 0, and rows with 1 or more are left out.
-                mQuery = "select 1 as ind,c.code as curr,nvl((select nvl(a2.openingbalance,0) from " & _
+                mQuery = "select 1 as ind,c.code as curr,nvl((select nvl(sum(a2.openingbalance),0) from " & _
                          "accounttype a1,accounts a2 where a1.code=1 and UPPER(a1.currencycode)=UPPER(c.code) and a1.glaccountnumber=a2.acno" & _
                          sBrach1 & "),0) opcash,(select nvl(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
                          "Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
@@ -517,7 +517,7 @@ Partial Public Class dBranchDayEnd
             Else
                 ' SQL Server uses the name=expression form for column aliases where Oracle puts
                 ' the alias after the expression. The resulting column names are the same.
-                mQuery = "select 1 as ind,c.code as curr, opcash=isnull((select isnull(a2.openingbalance,0) from " & _
+                mQuery = "select 1 as ind,c.code as curr, opcash=isnull((select isnull(sum(a2.openingbalance),0) from " & _
                          "accounttype a1,accounts a2 where a1.code=1 and a1.currencycode=c.code and a1.glaccountnumber=a2.acno" & _
                          sBrach1 & "),0), crdrcash=(select isnull(sum(d.amount),0) as amount from dailytransactions d,accounts a " & _
                          "Where d.vouchertype<>" & Enums.EnumClass.VoucherTypesEnum.Interest & " and d.AcNo = a.AcNo And d.AcType = a.AcType And d.CrDr = 1 And d.Authorised = 1 " & _
