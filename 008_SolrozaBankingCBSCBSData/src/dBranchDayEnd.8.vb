@@ -107,7 +107,7 @@ Partial Public Class dBranchDayEnd
                     ' Oracle has no UPDATE ... FROM, so the join is written as a correlated
                     ' subquery in SET and repeated in WHERE to choose the rows.
                     Dim UpdateSQL As String = "Update " & tmpTableName & " d set (amount,particulars,chequenumber,chequedate)= " & _
-                      "(Select csSum.ClgBal,null,null,null from " & tmpTableName & " d, " & _
+                      "(Select csSum.ClgBal,null,null,null from " & _
                       "(select c.acno, c.Dailytrndate, max(c.dailyAuto) as DailyAuto,Sum(c.Amount) as ClgBal " & _
                       "from clearingslipbooking c," & tmpTableName & " d2 where  c.acno=d2.acno and c.Dailytrndate = d2.Trndate And c.dailyauto = d2.auto and c.branchcode=d2.branchcode " & _
                       " group by c.BatchAuto,c.Acno,c.Dailytrndate) csSum where csSum.acno=d.acno and csSum.Dailytrndate = d.Trndate And csSum.dailyauto = d.auto) " & _
@@ -118,7 +118,7 @@ Partial Public Class dBranchDayEnd
 
                     ExecuteQuery(UpdateSQL, True, 180)
 
-                    UpdateSQL = "Update " & tmpTableName & " d set d.status=(select 1 from " & tmpTableName & "  d, clearingslipbooking cs  where d.auto = cs.dailyauto and cs.acno = d.acno " & _
+                    UpdateSQL = "Update " & tmpTableName & " d set d.status=(select 1 from clearingslipbooking cs  where d.auto = cs.dailyauto and cs.acno = d.acno " & _
                        "and cs.dailytrndate = d.trndate and cs.branchcode=d.branchcode  " & _
                        " and cs.dailyauto not in (select MAX(cs1.dailyauto) from clearingslipbooking cs1 where cs.DailyTrnDate=cs1.DailyTrnDate and cs.BranchCode=cs1.BranchCode and cs.BatchAuto=cs1.BatchAuto)) " & _
                        " where d.auto in   " & _
@@ -385,6 +385,7 @@ Barabar:
         Dim Sql As String
         Dim retDataTable As DataTable
         Dim strCondition As String
+        Dim strSubCondition As String = ""
 
         Try
             If IsNothing(pBrCode) Then
@@ -393,18 +394,19 @@ Barabar:
                 ' CLng makes a non-numeric branch code fail here, and the error reaches the caller
                 ' wrapped by LANVOVEXError.
                 strCondition = " and dt.BranchCode = " & CLng(pBrCode)
+                strSubCondition = " and d.BranchCode = " & CLng(pBrCode)
             End If
             ' The two texts differ only in nvl against IsNull and must stay in step.
             If DBType = DataBaseTypeEnum.Oracle Then
-                Sql = "Select dt.AcType, (Select nvl(count(*),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as CrVchTot," & _
-                      "(Select nvl(sum(amount),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as crchgtot," & _
-                      "(Select nvl(count(*),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as DrVchTot," & _
-                      "(Select nvl(sum(amount),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as drchgtot from DailyTransactions Dt where nvl(dt.Status,0)=0 and dt.Type=15 and dt.authorised=1 and AcType>1 and dt.vouchertakenfrom=999 " & strCondition & " group by dt.AcType"
+                Sql = "Select dt.AcType, (Select nvl(count(*),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as CrVchTot," & _
+                      "(Select nvl(sum(amount),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as crchgtot," & _
+                      "(Select nvl(count(*),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as DrVchTot," & _
+                      "(Select nvl(sum(amount),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and nvl(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as drchgtot from DailyTransactions Dt where nvl(dt.Status,0)=0 and dt.Type=15 and dt.authorised=1 and AcType>1 and dt.vouchertakenfrom=999 " & strCondition & " group by dt.AcType"
             Else
-                Sql = "Select dt.AcType, (Select isnull(count(*),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as CrVchTot," & _
-                      "(Select isnull(sum(amount),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as crchgtot," & _
-                      "(Select isnull(count(*),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as DrVchTot," & _
-                      "(Select isnull(sum(amount),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2) as drchgtot from DailyTransactions Dt where IsNull(dt.Status,0)=0 and dt.Type=15 and dt.authorised=1 and AcType>1 and dt.vouchertakenfrom=999 " & strCondition & " group by dt.AcType"
+                Sql = "Select dt.AcType, (Select isnull(count(*),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as CrVchTot," & _
+                      "(Select isnull(sum(amount),0) from DailyTransactions d Where d.crdr<4 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as crchgtot," & _
+                      "(Select isnull(count(*),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as DrVchTot," & _
+                      "(Select isnull(sum(amount),0) from DailyTransactions d Where d.crdr>3 And Dt.AcType=d.AcType and d.vouchertakenfrom=999 and IsNull(d.Status,0)=0 and d.Type=15 and d.authorised=1 and d.AcType>2" & strSubCondition & ") as drchgtot from DailyTransactions Dt where IsNull(dt.Status,0)=0 and dt.Type=15 and dt.authorised=1 and AcType>1 and dt.vouchertakenfrom=999 " & strCondition & " group by dt.AcType"
             End If
             retDataTable = OpenDataTable(Sql, TableName, True)
         Catch ex As Exception
