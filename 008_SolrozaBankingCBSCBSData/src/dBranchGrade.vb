@@ -45,7 +45,7 @@ Public Class dBranchGrade
 	Public Function AutoNo() As Integer
 		Try
 			Dim rs As New DataTable
-			Dim sQuery As String = "Select max(GradeId)+1 from BranchGrade "
+			Dim sQuery As String = "Select coalesce(max(GradeId),0)+1 from BranchGrade "
 			rs = OpenDataTable(sQuery, TableName)
 			AutoNo = Val(rs.Rows(0).Item(0))
 		Catch ex As Exception
