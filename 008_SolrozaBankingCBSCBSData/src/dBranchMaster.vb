@@ -75,6 +75,7 @@ Public Class dBranchMaster
         Try
             Dim intCount As Short
             Dim mBranchCode As Integer = 0
+            Dim mLastNewCode As Integer = 0
 
             ' intCount is a Short, so the table may hold at most 32,767 rows before the
             ' counter overflows.
@@ -85,6 +86,8 @@ Public Class dBranchMaster
                     ' rows also get a generated code.
                     If Val(rs.Rows(intCount)("Code").ToString) = 0 Then
                         mBranchCode = GetNextCode()
+                        If mBranchCode <= mLastNewCode Then mBranchCode = mLastNewCode + 1
+                        mLastNewCode = mBranchCode
                         rs.Rows(intCount)("Code") = mBranchCode
                     Else
                         mBranchCode = Val(rs.Rows(intCount)("Code").ToString)
@@ -642,7 +645,7 @@ Public Class dBranchMaster
             ' Returns only cheque batches for the given clearing type and date that were sent
             ' to the branch, received by it and have Status 1, with a null status counted as
             ' 0.
-            sSql = "select b.Code,b.Name from BranchWiseCheques bw inner join BranchMaster b on bw.BranchCode=b.code WHERE ClgType=" & bytClgType & " AND ClgDate='" & GetDateStringForSQL(dtClgDate, False) & "' AND SendToBranch=1 AND isnull(Status,0)=1 AND RecdByBranch=1"
+            sSql = "select b.Code,b.Name from BranchWiseCheques bw inner join BranchMaster b on bw.BranchCode=b.code WHERE ClgType=" & bytClgType & " AND ClgDate='" & GetDateStringForSQL(dtClgDate, False) & "' AND SendToBranch=1 AND " & GetIsNullForSQL() & "(Status,0)=1 AND RecdByBranch=1"
             getBranchListForDataGeneration = OpenDataTable(sSql, "", True)
         Catch excp As Exception
             Throw LANVOVEXError(excp, "getBranchListForDataGeneration", gModuleName, True)
@@ -711,7 +714,7 @@ Public Class dBranchMaster
                 sSql.Append(" And G.AcNo in (Select ca.TellerGLAcNo from CashierAccounts CA, Users U where ")
                 sSql.Append(" CA.CashierId = u.Code And Nvl(u.authorised, 0) = 1 And u.Indicator <> 99 ")
                 sSql.Append(" AND u.Indicator <> 9 AND Nvl(u.Disabled,0)=0 AND Nvl(ca.TellerGLAcNo,0) > 0  ")
-                sSql.Append(" AND Nvl(ca.CurrencyCode,'') <> '') ")
+                sSql.Append(" AND ca.CurrencyCode IS NOT NULL) ")
                 ' Every account type's GL number is left out. The row's own ClosingBalance is
                 ' such a GL account, so this keeps it from being added a second time through
                 ' the teller sums.
@@ -723,7 +726,7 @@ Public Class dBranchMaster
                 sSql.Append(" And G.AcNo in (Select ca.TellerGLAcNo from CashierAccounts CA, Users U where ")
                 sSql.Append(" CA.CashierId = u.Code And Nvl(u.authorised, 0) = 1 And u.Indicator <> 99 ")
                 sSql.Append(" AND u.Indicator <> 9 AND Nvl(u.Disabled,0)=0 AND Nvl(ca.TellerGLAcNo,0) > 0 ")
-                sSql.Append(" AND Nvl(ca.CurrencyCode,'') <> '') ")
+                sSql.Append(" AND ca.CurrencyCode IS NOT NULL) ")
                 sSql.Append(" And G.AcNo not in (Select Nvl(GLAccountNumber,0) from AccountType)),0) As TellerBalanceCA, ")
                 ' BalanceAtBanks sums the branch's GroupBalanceAccounts with ApplyBy 'C' in
                 ' the row's currency.
@@ -761,15 +764,7 @@ Public Class dBranchMaster
                 sSql.Append(" CA.CashierId=u.Code  and ISNULL(u.authorised,0)=1 AND u.Indicator<>99   ")
                 sSql.Append(" AND u.Indicator <> 9 AND ISNULL(u.Disabled,0)=0 AND ISNULL(ca.TellerGLAcNo,0) > 0  ")
                 sSql.Append(" AND ISNULL(ca.CurrencyCode,'') <> '') ")
-                sSql.Append(" And G.AcNo not in (Select isnull(GLAccountNumber,0) from AccountType)),")
-                sSql.Append("(SELECT SUM(g.clearbalance) ")
-                sSql.Append(" FROM accountmaster g, Accounts A WHERE G.AcNo=A.Acno ")
-                sSql.Append(" And g.BranchCode = d.BranchCode and a.CurrencyCode=c.CurrencyCode ")
-                sSql.Append(" And G.AcNo in (Select ca.TellerGLAcNo from CashierAccounts CA, Users U where ")
-                sSql.Append(" CA.CashierId=u.Code  and ISNULL(u.authorised,0)=1 AND u.Indicator<>99   ")
-                sSql.Append(" AND u.Indicator <> 9 AND ISNULL(u.Disabled,0)=0 AND ISNULL(ca.TellerGLAcNo,0) > 0  ")
-                sSql.Append(" AND ISNULL(ca.CurrencyCode,'') <> '') ")
-                sSql.Append(" And G.AcNo not in (Select isnull(GLAccountNumber,0) from AccountType))) ")
+                sSql.Append(" And G.AcNo not in (Select isnull(GLAccountNumber,0) from AccountType)),0) ")
                 sSql.Append(",TellerBalanceCA=isnull((SELECT SUM(g.ClearBalance)  ")
                 sSql.Append(" FROM AccountMaster G, Accounts A WHERE G.AcNo=A.Acno  ")
                 sSql.Append(" And g.BranchCode = d.BranchCode and a.CurrencyCode=c.CurrencyCode ")
@@ -821,8 +816,6 @@ Public Class dBranchMaster
                     'Within Limit
                     If (rows("TotalBalance") < rows("MinTellerLimit")) _
                     Or (rows("TotalBalance") > rows("MaxTellerLimit")) Then
-
-                    Else
                         rows.Delete()
                     End If
                 ElseIf Indicator = 3 Then
@@ -1038,7 +1031,7 @@ Public Class dBranchMaster
             mBrEmailID = ExecuteScalar(sSql, True)
 
             ' An unknown branch returns an empty string.
-            If IsNothing(mBrEmailID) Then
+            If IsNothing(mBrEmailID) OrElse IsDBNull(mBrEmailID) Then
                 GetBranchEmailID = ""
                 Exit Function
             Else
