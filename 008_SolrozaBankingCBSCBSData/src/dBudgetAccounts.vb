@@ -81,6 +81,7 @@ Public Class dBudgetAccounts
 
             sSql = "Select * From BudgetAccounts" & _
                    " where " & GetIsNullForSQL() & "(Status,0) <> 9" & _
+                   sFilter & _
                    " Order By BudgetId "
             Return MyBase.OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
@@ -171,11 +172,15 @@ Public Class dBudgetAccounts
                     strSql.Append(" update BudgetDetails set CurrYrActualExpense=CurrYrActualExpense+ ")
                     strSql.Append(" (select sum(amount) from dailytransactions d , budgetaccounts b,BudgetDetails bd ")
                     strSql.Append(" where d.acno = b.acno and b.budgetid=bd.budgetid and d.branchcode = bd.branchcode ")
+                    strSql.Append(" and bd.budgetyear=(select to_char(yearenddate,'yyyy') from bankparameters) ")
+                    strSql.Append(" and b.budgetid=BudgetDetails.budgetid and d.branchcode=BudgetDetails.branchcode ")
                     strSql.Append(" and d.Authorised=1 AND nvl(d.Status,0)=0 and crdr > 3 ")
                     strSql.Append(" group by b.budgetid,d.branchcode) ")
-                    strSql.Append(" where (budgetid,branchcode) = (select b.budgetid,d.branchcode ")
+                    strSql.Append(" where budgetyear=(select to_char(yearenddate,'yyyy') from bankparameters) ")
+                    strSql.Append(" and (budgetid,branchcode) in (select b.budgetid,d.branchcode ")
                     strSql.Append(" from dailytransactions d , budgetaccounts b,BudgetDetails bd ")
                     strSql.Append(" where d.acno = b.acno and b.budgetid=bd.budgetid and d.branchcode = bd.branchcode ")
+                    strSql.Append(" and d.Authorised=1 AND nvl(d.Status,0)=0 and crdr > 3 ")
                     strSql.Append(" group by b.budgetid,d.branchcode) ")
 
                 Case DataBaseTypeEnum.SQLSERVER
@@ -187,8 +192,10 @@ Public Class dBudgetAccounts
                     strSql.Append(" where d.acno = b.acno and b.budgetid=bd.budgetid and d.branchcode = bd.branchcode ")
                     'update from daily transaction amount
                     strSql.Append(" and d.Authorised=1 AND isnull(d.Status,0)=0 and crdr > 3 ")
+                    strSql.Append(" and bd.budgetyear=(select year(yearenddate) from bankparameters) ")
                     strSql.Append(" group by b.budgetid,d.branchcode) a ")
                     strSql.Append(" where a.budgetid =BudgetDetails.budgetid and a.branchcode = BudgetDetails.branchcode ")
+                    strSql.Append(" and BudgetDetails.budgetyear=(select year(yearenddate) from bankparameters) ")
             End Select
             Return ExecuteQuery(strSql.ToString, True, 180)
         Catch ex As Exception
