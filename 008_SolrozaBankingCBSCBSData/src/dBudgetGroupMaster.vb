@@ -32,7 +32,7 @@ Public Class dBudgetGroupMaster
             If DBType = DataBaseTypeEnum.oracle Then
                 For Each drowcheck As DataRow In dt.Rows
                     If drowcheck.RowState = DataRowState.Added Then
-                        dt.Rows(0)("BudgetGroupId") = Val(GetNextSequenceValue("seq_budgetgroupmaster"))
+                        drowcheck("BudgetGroupId") = Val(GetNextSequenceValue("seq_budgetgroupmaster"))
                     End If
                 Next
             End If
@@ -49,6 +49,7 @@ Public Class dBudgetGroupMaster
             If pAuto <> 0 Then sFilter = " and BudgetGroupId = " & pAuto
             sSql = "Select * From BudgetGroupMaster" & _
                    " where " & GetIsNullForSQL() & "(Status,0) <> 9" & _
+                   sFilter & _
                    " Order By BudgetGroupId "
             Return MyBase.OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
