@@ -26,10 +26,10 @@ Public Class dBudgetMaster
         Try
             If DBType = DataBaseTypeEnum.oracle Then
                 For Each dr As DataRow In dt.Rows
-                    ' On Oracle, when the first row is new, budgetid is filled from
+                    ' On Oracle, each new row has its budgetid filled from
                     ' seq_budgetmaster before the save.
-                    If dt.Rows(0).RowState = DataRowState.Added Then
-                        dt.Rows(0)("budgetid") = Val(GetNextSequenceValue("seq_budgetmaster"))
+                    If dr.RowState = DataRowState.Added Then
+                        dr("budgetid") = Val(GetNextSequenceValue("seq_budgetmaster"))
                     End If
                 Next
             End If
