@@ -409,15 +409,15 @@ Public Class dBudgetPraposal
             End Select
 
             ' Zone and zonecode read 0 when the branch's city, region or zone cannot be found.
-            sSQL.Append("budgetid,budgetgroupid,balancesheettype,budgetname,budgetgroupname,branchcode," & GetIsNullForSQL() & "(zone,0)  as zone," & GetIsNullForSQL() & "(zonecode,0) as zonecode,branchname,")
+            sSQL.Append("budgetid,budgetgroupid,balancesheettype,budgetname,budgetgroupname,branchcode," & GetIsNullForSQL() & "(zone,0)  as zone," & GetIsNullForSQL() & "(zonecode,0) as zonecode,branchname")
             Select Case AppropriationType
                 Case "A"
                 Case "H"
-                    sSQL.Append("FirstHalf,SecondHalf")
+                    sSQL.Append(",FirstHalf,SecondHalf")
                 Case "Q"
-                    sSQL.Append("Firstquarter,secondquarter,thirdquarter,fourthquarter")
+                    sSQL.Append(",Firstquarter,secondquarter,thirdquarter,fourthquarter")
                 Case "M"
-                    sSQL.Append("FirstMonth,SecondMonth,ThirdMonth,ForthMonth,FifthMonth,SixthMonth,SeventhMonth,EighthMonth,NinthMonth,TenthMonth,EleventhMonth,TwelfthMonth")
+                    sSQL.Append(",FirstMonth,SecondMonth,ThirdMonth,ForthMonth,FifthMonth,SixthMonth,SeventhMonth,EighthMonth,NinthMonth,TenthMonth,EleventhMonth,TwelfthMonth")
             End Select
             sSQL.Append(" From ( select x.*,")
             Select Case AppropriationType
@@ -546,7 +546,7 @@ Public Class dBudgetPraposal
             sSQL.Append("left outer join BudgetAccounts a on bd.budgetid=a.budgetid  ")
             ' Only authorised transactions with a null or 0 status are joined. Putting these
             ' conditions in the ON clause keeps budgets without such transactions in the result.
-            sSQL.Append("left outer join DailyTransactions d on a.acno=d.acno and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 ")
+            sSQL.Append("left outer join DailyTransactions d on a.acno=d.acno and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 and bd.branchcode=d.branchcode ")
             sSQL.Append("left outer join Budgetmaster b on bd.budgetid=b.budgetid ")
             sSQL.Append("left outer join branchmaster bm on bd.branchcode=bm.code  ")
             sSQL.Append("left outer join cities s on bm.citycode=s.code  ")
@@ -602,7 +602,7 @@ Public Class dBudgetPraposal
             sSQL.Append("left outer join cities s on bm.citycode=s.code ")
             sSQL.Append("left outer join regions r on s.region=r.code ")
             sSQL.Append("left outer join zones z on r.zone=z.code ")
-            sSQL.Append("WHERE  " & GetIsNullForSQL() & "(m.status,0)<>9 ")
+            sSQL.Append("WHERE  " & GetIsNullForSQL() & "(a.status,0)<>9 ")
             If BranchCode <> 0 Then
                 sSQL.Append("and bd.Branchcode=" & BranchCode)
             End If
@@ -818,15 +818,15 @@ Public Class dBudgetPraposal
                     sSQL.Append("case when balancesheettype in(1,3) then Eleventhcreditamount-Eleventhdebitamount else Eleventhdebitamount - Eleventhcreditamount end   EleventhAmount,")
                     sSQL.Append("case when balancesheettype in(1,3) then Twelfthcreditamount-Twelfthdebitamount else Twelfthdebitamount - Twelfthcreditamount end  TwelfthAmount,")
             End Select
-            sSQL.Append("budgetid,name,acno,budgetgroupid,balancesheettype,budgetname,budgetgroupname,branchcode,zone,zonecode,branchname,")
+            sSQL.Append("budgetid,name,acno,budgetgroupid,balancesheettype,budgetname,budgetgroupname,branchcode,zone,zonecode,branchname")
             Select Case AppropriationType
                 Case "A"
                 Case "H"
-                    sSQL.Append("FirstHalf,SecondHalf")
+                    sSQL.Append(",FirstHalf,SecondHalf")
                 Case "Q"
-                    sSQL.Append("Firstquarter,secondquarter,thirdquarter,fourthquarter")
+                    sSQL.Append(",Firstquarter,secondquarter,thirdquarter,fourthquarter")
                 Case "M"
-                    sSQL.Append("FirstMonth,SecondMonth,ThirdMonth,ForthMonth,FifthMonth,SixthMonth,SeventhMonth,EighthMonth,NinthMonth,TenthMonth,EleventhMonth,TwelfthMonth")
+                    sSQL.Append(",FirstMonth,SecondMonth,ThirdMonth,ForthMonth,FifthMonth,SixthMonth,SeventhMonth,EighthMonth,NinthMonth,TenthMonth,EleventhMonth,TwelfthMonth")
             End Select
             sSQL.Append(" From ( select x.*,")
             Select Case AppropriationType
