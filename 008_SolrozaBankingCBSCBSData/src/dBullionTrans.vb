@@ -9,7 +9,7 @@ Public Class dBullionTrans
     Public Function GetRecord(ByVal pAuto As Integer, ByVal mTrnDate As Object, Optional ByVal strSQL As String = "") As DataTable
         Try
             Dim sSql As String
-            If IsNothing(strSQL) Or strSQL <> "" Then
+            If Not IsNothing(strSQL) AndAlso strSQL <> "" Then
                 sSql = strSQL
             Else
                 ' When mTrnDate is Nothing the date condition is dropped and Auto alone selects
