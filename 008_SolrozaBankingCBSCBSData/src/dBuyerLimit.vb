@@ -68,8 +68,8 @@ Public Class dBuyerLimit
                                                      " where (a.IsAuthorised= 0 or a.IsAuthorised is Null) and " & GetIsNullForSQL() & "(a.Status,0)<>9  and a.BranchCode =" & lngBranchId & userWisewhere & " Order By a.AcNo"
             ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Oracle form, using a comma join and nvl.
-                sqlstr = " Select a.AcNo,a.BuyerCode,a.BuyerLimit,a.TotalLimit,u.AlphaCode from BuyerLimit a , Users u where " & _
-                        " a.Operator = u.Code and (a.IsAuthorised= 0 or a.IsAuthorised is Null) and nvl(a.Status,0)<>9  and a.BranchCode =" & lngBranchId & userWisewhere & " Order By a.AcNo"
+                sqlstr = " Select a.AcNo,a.BuyerCode,a.BuyerLimit,a.TotalLimit,u.AlphaCode,a.limitNo from BuyerLimit a , Users u where " & _
+                        " a.Operator = u.Code(+) and (a.IsAuthorised= 0 or a.IsAuthorised is Null) and nvl(a.Status,0)<>9  and a.BranchCode =" & lngBranchId & userWisewhere & " Order By a.AcNo"
             End If
             dtRateList = OpenDataTable(sqlstr, TableName, True)
             Return dtRateList
@@ -142,7 +142,7 @@ Public Class dBuyerLimit
             ' For lctype 1, unusedlimit becomes lcamount minus (current unusedlimit plus
             ' sanctionAmt). For example, lcamount 1000, unused 200 and sanction 300 give 500.
             ' Lctype 2 sets 0, and any other type sets null because the CASE has no ELSE.
-            ssql = "update BuyerLimit set unusedlimit= case lctype when 1 then isnull(lcamount,0)-(isnull(unusedlimit,0)+" & sanctionAmt & ")  when 2 then 0 end where Branchcode = " & branchCode & " AND Acno = " & acno & " and BuyerCode = " & buyerCode & " and limitno=" & limitNo
+            ssql = "update BuyerLimit set unusedlimit= case lctype when 1 then " & GetIsNullForSQL() & "(lcamount,0)-(" & GetIsNullForSQL() & "(unusedlimit,0)+" & sanctionAmt & ")  when 2 then 0 end where Branchcode = " & branchCode & " AND Acno = " & acno & " and BuyerCode = " & buyerCode & " and limitno=" & limitNo
             Return ExecuteQuery(ssql, True, 180)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateBuyerLimit", gModuleName, True)
