@@ -27,7 +27,7 @@ Public Class dBuyerMaster
             ' 43. Rows with a nonzero Code keep it.
             Dim nextcode As Integer = GetNextCodeNo(TableName)
             For Each row As DataRow In dt.Rows
-                If IsDBNull(row("Code")) OrElse CInt(row("Code")) = 0 Then
+                If row.RowState <> DataRowState.Deleted AndAlso (IsDBNull(row("Code")) OrElse CInt(row("Code")) = 0) Then
                     row("Code") = nextcode
                     nextcode = nextcode + 1
                 End If
