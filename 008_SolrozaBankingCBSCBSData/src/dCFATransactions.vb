@@ -77,13 +77,14 @@ Public Class dCFATransactions
         Try
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' AcType is the old number up to its first '-'; "12-345" gives "12". Keep this
-                ' text and the one below in step, as they differ only in function names.
+                ' text and the one below in step, as they differ only in function names and in
+                ' the one below yielding NULL, as here, when there is no '-'.
                 mstrSelQry = "SELECT a.AcNo,a.Name,a.eefcaper AS DebitIntRate, substr(oldacno,1,instr(oldacno,'-')-1) as AcType,am.Clearbalance as Balance  " & _
                         " FROM Accounts a ,accounttype b,accountmapping m ,accountmaster am WHERE a.CustomerNumber=" & pCustNo & " AND a.AcType=" & pAcType & " AND a.Status <> 9 AND a.Authorised=0 " & _
                         " and a.actype = b.code and m.acno = a.acno and a.acno = am.acno  " & _
                         " ORDER BY a.AcNo"
             Else
-                mstrSelQry = "SELECT a.AcNo,a.Name,a.eefcaper AS DebitIntRate, substring(oldacno,1,charindex('-',oldacno)-1) as AcType,am.Clearbalance as Balance  " & _
+                mstrSelQry = "SELECT a.AcNo,a.Name,a.eefcaper AS DebitIntRate, substring(oldacno,1,nullif(charindex('-',oldacno),0)-1) as AcType,am.Clearbalance as Balance  " & _
                        " FROM Accounts a ,accounttype b,accountmapping m ,accountmaster am WHERE a.CustomerNumber=" & pCustNo & " AND a.AcType=" & pAcType & " AND a.Status <> 9 AND a.Authorised=0 " & _
                        " and a.actype = b.code and m.acno = a.acno and a.acno = am.acno  " & _
                        " ORDER BY a.AcNo"
