@@ -106,7 +106,7 @@ Public Class dCMSPickupPointMst
             sSql = " select c.code,c.Name,c.Add1,c.Add2,c.Add3 ,u.AlphaCode as Opr,c.EntryNode ," & GetIsNullForSQL() & "(c.Status,0) as status ,u1.AlphaCode as CorrectionOpr " & _
                         "  from CMSPickupPointMst c LEFT OUTER JOIN Users u ON c.Operator = u.Code " & _
                     "    LEFT OUTER JOIN Users u1 ON c.CorrectionOpr = u1.Code" & _
-                    "    Where " & GetIsNullForSQL() & "(c.Authorised, 0) = 0 "
+                    "    Where " & GetIsNullForSQL() & "(c.Authorised, 0) = 0 " & AlphaCode
 
             rs = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
