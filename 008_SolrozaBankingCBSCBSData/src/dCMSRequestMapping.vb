@@ -161,7 +161,7 @@ Public Class dCMSRequestMapping
             ' requests keep their state, so a repeated call changes nothing.
             SQL = "Update CMSRequestMapping Set Status=1,CollectionBatchId=" & pCollectionBatchId & " where RequestNo in (" & _
                         String.Join(",", mSafeList) & ") and Authorised=1 and " & GetIsNullForSQL() & "(Status,0)=0"
-            ExecuteQuery(SQL, True, 180)
+            Return ExecuteQuery(SQL, True, 180) > 0
         Catch Ex As Exception
             Throw LANVOVEXError(Ex, "UpdateRequestAsCollected", gModuleName, True)
         End Try
