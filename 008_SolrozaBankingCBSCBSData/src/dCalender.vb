@@ -189,11 +189,11 @@ Public Class dCalender
         Dim lsSQL As String
         Dim lsCode As Object
         Try
-            ' Because of the HAVING clause, a row comes back only when the number of calender rows
-            ' on that date, excluding 9999, equals the number of branches other than 9999. For
-            ' example, 12 branches and 12 rows gives 12, which returns True. Unequal counts give
+            ' Because of the HAVING clause, a row comes back only when the number of distinct branches
+            ' with a calender row on that date, excluding 9999, equals the number of branches other than 9999. For
+            ' example, 12 branches each with a holiday row gives 12, which returns True. Unequal counts give
             ' no row.
-            lsSQL = "select count(*) from calender where branchcode<>9999 and holidaydate='" & GetDateStringForSQL(CDate(pDate)) & "' having count(*)=(select count(*) from branchmaster where code<>9999)"
+            lsSQL = "select count(distinct branchcode) from calender where branchcode<>9999 and holidaydate='" & GetDateStringForSQL(CDate(pDate)) & "' having count(distinct branchcode)=(select count(*) from branchmaster where code<>9999)"
             lsCode = ExecuteScalar(lsSQL, True)
             If Not lsCode Is Nothing Then
                 If CInt(lsCode) > 0 Then
