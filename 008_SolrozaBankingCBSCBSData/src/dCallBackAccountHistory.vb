@@ -6,11 +6,13 @@ Public Class dCallBackAccountHistory
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dCallBackAccountHistory"
 
     ''' <summary>
-    ''' The query comes only from sQuery, so callers must pass the full statement.
+    ''' When sQuery is empty, the record is fetched by its Auto number; otherwise sQuery is run as given.
     ''' </summary>
     Public Function GetRecord(ByVal pAutoNo As Integer, Optional ByRef sQuery As String = "") As DataTable
         Try
-            GetRecord = Me.OpenDataTable(sQuery, TableName)
+            Dim lsQuery As String = sQuery
+            If lsQuery = "" Then lsQuery = "Select * From " & TableName & " Where Auto=" & pAutoNo
+            GetRecord = Me.OpenDataTable(lsQuery, TableName)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
