@@ -148,12 +148,12 @@ Public Class dCashDepoScrollMst
                         ' smsreqcodelist holds comma-separated city names. The like patterns match
                         ' the city at the end or the start of that list. DBType 2 joins strings
                         ' with ||, the others with +.
-                        qurstring.Append(" on UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName)" _
-                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%' " _
+                        qurstring.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName)" _
+                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%') " _
                                         & " and b.Code=" & pBranchCode)
                     Else
-                        qurstring.Append(" on UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName)" _
-                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%' " _
+                        qurstring.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName)" _
+                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%') " _
                                         & " and b.Code=" & pBranchCode)
                     End If
                 End If
