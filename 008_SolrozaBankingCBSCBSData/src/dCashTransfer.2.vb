@@ -144,8 +144,8 @@ Partial Public Class dCashTransfer
                          " NVL(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then 'C' end  ,'Z') || " &
                          " NVL(case when  co.descr Like '%Individual%' then 'A' " &
                          "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " &
-                         " when  co.descr like '%Central/ State Government%' then 'C' " &
-                         " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') || " &
+                         " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " &
+                         " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') || " &
                          " to_char(a.OpeningDate,'DD') ||    " &
                          " to_char(a.OpeningDate,'MM') ||    " &
                          " to_char(a.OpeningDate,'YYYY') ||   " &
@@ -154,8 +154,8 @@ Partial Public Class dCashTransfer
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) as Col1 " &
-                         " from  CBSTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " &
-                         " where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno and NVL(a.status,0) <> 9 " &
+                         " from  Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " &
+                         " where a.acno in (select acno from CBSTRN) and a.acno = am.acno and NVL(a.status,0) <> 9 " &
                          "and NVL(a.Authorised,0)  = 0 and  a.branchCode = b.code and a.acno between " & pFAcno & " and " & pTAcno & " and c.Code = a.CustomerNumber "
             Else
                 If Not IsNothing(pDate) Then
@@ -248,7 +248,7 @@ Partial Public Class dCashTransfer
                                    "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
                                    "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
                                    "left(isnull(b.BSRCode,'') + space(7),7) +    " &
-                                   "Right('0000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
+                                   "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                    "left(isnull(a.Name,'') + space(80),80) +   " &
                                    "isnull(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then " &
                                    "'C' end  ,'Z')  +    " &
@@ -277,14 +277,14 @@ Partial Public Class dCashTransfer
                                "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
                                "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
                                "left(isnull(b.BSRCode,'') + space(7),7) +    " &
-                               "Right('0000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
+                               "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                "left(isnull(a.Name,'') + space(80),80) +   " &
                                "isnull(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then " &
                                "'C' end  ,'Z')  +    " &
                                "isnull(case when  co.descr Like '%Individual%' then 'A' " &
                                "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " &
-                               " when  co.descr like '%Central/ State Government%' then 'C' " &
-                               " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') +   " &
+                               " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " &
+                               " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') +   " &
                                "Right('00' + rtrim(ltrim(  isnull(convert(char(2),day(a.OpeningDate)),'')   ) ),2) +  " &
                                "Right('00' + rtrim(ltrim(  isnull(convert(char(2),month(a.OpeningDate)),'')  )),2) +  " &
                                "Right('0000' + rtrim(ltrim(  isnull(convert(char(4),year(a.OpeningDate)),'')  )),4) +  " &
