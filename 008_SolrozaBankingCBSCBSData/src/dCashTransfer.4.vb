@@ -34,20 +34,20 @@ Partial Public Class dCashTransfer
                 ' rightmost digits, so account 12345 becomes fifteen zeros followed by 12345.
                 ' Oracle concatenates a null as empty, so a null pin comes out as one space
                 ' followed by five zeros, and a null text field becomes all spaces.
-                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto," &
+                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, Col1 from (select distinct " &
                 " 'LPE' ||  " &
-                 Right("00" & ctlMonth, 2) & " ||  " &
+                 "'" & Right("00" & ctlMonth, 2) & "' ||  " &
                  Right("0000" & ctlYear, 4) & " || " &
                 " '000001' || " &
                     " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " &
                     " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " &
                     " 'A' || " &
                     " substr(c.Name || rpad(' ',80,' '),1,80) || " &
-                    " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-19 ) || " &
+                    " substr(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-9 ) || " &
                     " substr(' ' || rpad(' ',50,' '),1,50) || " &
-                    " to_char(c.RegistrationDate,'DD') ||    " &
-                    " to_char(c.RegistrationDate,'MM') ||    " &
-                    " to_char(c.RegistrationDate,'YYYY') ||   " &
+                    " NVL(to_char(c.RegistrationDate,'DD'),'00') ||    " &
+                    " NVL(to_char(c.RegistrationDate,'MM'),'00') ||    " &
+                    " NVL(to_char(c.RegistrationDate,'YYYY'),'0000') ||   " &
                     " NVL(case when  co.descr Like '%Sole Proprietorship%' then 'A' " &
                     " when  co.descr like '%Firm%' then 'B' " &
                     " when  co.descr like '%HUF%' then 'C' " &
@@ -70,7 +70,7 @@ Partial Public Class dCashTransfer
                     " substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))))-5 ) || " &
                     " substr(C.ResPhone1 || rpad(' ',30,' '),1,30) || " &
                     " substr(C.ResFax || rpad(' ',30,' '),1,30) || " &
-                    " substr(C.EmailID || rpad(' ',30,' '),1,30) || " &
+                    " substr(C.EmailID || rpad(' ',50,' '),1,50) || " &
                     " substr(c.OfficeAddress1 || rpad(' ',45,' '),1,45) || " &
                     " substr(c.OfficeAddress2 || rpad(' ',45,' '),1,45) || " &
                     " substr(c.OfficeAddress3 || rpad(' ',45,' '),1,45) || " &
@@ -84,7 +84,8 @@ Partial Public Class dCashTransfer
             " where t.acno = a.acno and " &
             " c.code = a.customerNumber" &
             " And a.acno between " & pFAcno & " and " & pTAcno &
-            " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  "
+            " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  " &
+            " and a.branchcode = b.code ) "
             Else
                 ' Under bank nature 20 the constitution letter is taken straight from constType,
                 ' and a null registration date is written as eight spaces. The other SQL Server
@@ -362,7 +363,7 @@ Partial Public Class dCashTransfer
                 " 'CBA' || " &
                 " '00000001' || " &
                 " 'CTL' ||  " &
-                 Right("00" & ctlMonth, 2) & " ||  " &
+                 "'" & Right("00" & ctlMonth, 2) & "' ||  " &
                  Right("0000" & ctlYear, 4) & " || " &
                  " substr(Bm.BankName || rpad(' ',80,' '),1,80) || " &
                   " 'A' ||   " &
