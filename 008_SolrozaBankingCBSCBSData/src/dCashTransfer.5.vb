@@ -77,7 +77,11 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                 ' AcNo, TrnDate order.
                 ExecuteQuery("Insert into ARFTRNTMP (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRN", True, 180)
                 ExecuteQuery("Truncate table ARFTRN", True, 180)
-                ExecuteQuery("Insert into ARFTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                If DBType = DataBaseTypeEnum.Oracle Then
+                    ExecuteQuery("Insert into ARFTRN (Auto,AcNo,Col1,TrnDate) select rownum,AcNo,Col1,TrnDate from (select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto)", True, 180)
+                Else
+                    ExecuteQuery("Insert into ARFTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                End If
                 DeleteDummyTable("ARFTRNTMP")
             End If
 
@@ -113,7 +117,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                         TrnTableName = GetTrnMonthTableName(pFDate, True)
                     Else
                         'Code for view
-                        If FYear <> TYear OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
+                        If FYear <> TYear OrElse FMon <> TMon Then
                             Try
                                 ' Leftovers from an earlier run would block the create statements
                                 ' below. Errors are ignored so a missing object does not stop the
@@ -148,12 +152,12 @@ Partial Public Class dCashTransfer : Inherits clsCommon
 
                             Select Case DBType
                                 Case DataBaseTypeEnum.Oracle
-                                    ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                    ExecuteQuery("Create table tmptable as select * from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                                 Case DataBaseTypeEnum.SqlServer
                                     ' The index creation below applies only to SQL Server, where
                                     ' it serves the repeated trndate, acno and type lookups in the
                                     ' correlated subqueries.
-                                    ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                    ExecuteQuery("Select * into tmptable  from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                                     'create index on tmptable for performance
                                     ExecuteQuery(" create index ix_tmptable_trndate on tmptable (trndate);create index ix_tmptable_Acno on tmptable (Acno);create index ix_tmptable_type on tmptable (Type,status); ", True, 180)
                             End Select
@@ -169,7 +173,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
 
                     ' Col1 layout on Oracle, by position: 1-3 TRN, 4-9 placeholder, 10-16 BsrCode,
                     ' 17-36 Acno and 37-56 Auto (both zero padded to 20), 57-64 DDMMYYYY, 65 C, 66
-                    ' C/D, 67-86 amount with its decimal point removed, 87-89 currency, 90 X,
+                    ' C/D, 67-86 amount rounded to whole units, 87-89 currency, 90 X,
                     ' 91-100 Particulars. Acno 12345 becomes 15 zeros followed by 12345.
                     strSQL = " Create Table " & TempTable & " as " & _
                       "select " & _
@@ -189,7 +193,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                       "  to_char(x.trndate,'YYYY') || " & _
                       "   'C' ||  " & _
                       "    NVL(case  when  x.crdr < 4 then 'C' end ,'D') || " & _
-                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) || " & _
+                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) || " & _
                       " substr(x.CurrencyCode || rpad(' ',3,' '),1,3) || " & _
                       " 'X' ||  " & _
                       "  " & _
@@ -234,7 +238,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                       "  Right('00' + rtrim(ltrim(  isnull(convert(char(2),month(x.trnDate)),'')   )),2) + '-' + " & _
                       "  Right('00' + rtrim(ltrim(  isnull(convert(char(2),day(x.trnDate)),'')   )),2) +  " & _
                       "   Right(space(20) + rtrim(ltrim(convert(char(20),x.Auto))),20) + " & _
-                      "    left(case when x.crdr in(1 , 4) then 'C' when x.crdr in(2 , 5) then 'A' when x.crdr in(3 , 5) then  'B' else 'Z' End  + space(1),1) + " & _
+                      "    left(case when x.crdr in(1 , 4) then 'C' when x.crdr in(2 , 5) then 'A' when x.crdr in(3 , 6) then  'B' else 'Z' End  + space(1),1) + " & _
                       "      isnull(case  when  x.crdr < 4 then 'C' end ,'D')  + " & _
                       "      Right('00000000000000000000' + rtrim(ltrim(convert(char(20),replace((convert(int,round(x.Amount,0))),'.','')))),20) + " & _
                       "    left(isnull(x.CurrencyCode,'') + space(3),3) + " & _
@@ -311,7 +315,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                       "  to_char(x.trndate,'YYYY') || " & _
                       "   'C' ||  " & _
                       "    NVL(case  when  x.crdr < 4 then 'C' end ,'D') || " & _
-                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) || " & _
+                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) || " & _
                       " substr(x.CurrencyCode || rpad(' ',3,' '),1,3) || " & _
                       " 'X' ||  " & _
                       "  " & _
@@ -376,7 +380,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
             ' change to the layout above must be mirrored here.
             If DBType = DataBaseTypeEnum.Oracle Then
                 dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn," & _
-                    "substr('000000' + to_char(Auto),1,6) as csvCol2Auto, " & _
+                    "lpad(to_char(Auto),6,'0') as csvCol2Auto, " & _
                     " substr(col1,10,7) as csvCol3BsrCode, " & _
                     " substr(col1,17,20) as csvCol4AcNo, " & _
                     " substr(col1,37,20) as csvCol5Auto, " & _
@@ -407,7 +411,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                     "  substring(col1,164,1) as csvDesposOfFund, " & _
                     "  '' as csvInstName, " & _
                     " '' as csvInstRefNo, " & _
-                    "  replace(substring(col1,106,50),',',' ') as csvCol14Parti  " & _
+                    "  replace(substring(col1,230,50),',',' ') as csvCol14Parti  " & _
                 " from ARFTRN Order by acno,trnDate  ", "", True)
             End If
             tbl = OpenDataTable(strSQL, "", True)
