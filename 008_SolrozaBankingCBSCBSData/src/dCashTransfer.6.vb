@@ -39,7 +39,7 @@ Partial Public Class dCashTransfer
                 ' after a zero prefix, e.g. 4001 becomes 004001.
                 pSQL = " Create Table " & TempTable & _
                     " as select cast(Rownum as Number(10)) AS Auto, 'BRC' ||   " & _
-                    Right("00" & pMonth, 2) & " ||  " & _
+                    "'" & Right("00" & pMonth, 2) & "' ||  " & _
                     Right("0000" & pYear, 4) & " ||  '000001' || " & _
                     "  substr(b.Name || rpad(' ',80,' '),1,80) || " & _
                     " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " & _
@@ -188,23 +188,23 @@ Partial Public Class dCashTransfer
                 ' 213.
                 pSQL = " Create Table " & TempTable & _
                     " as select cast(Rownum as Number(10)) AS Auto, " & _
-                      " 'RAC' ||   " & Right("00" & pMonth, 2) & " ||  " & Right("0000" & pYear, 4) & " ||  '000001' ||  " & _
+                      " 'RAC' ||   '" & Right("00" & pMonth, 2) & "' ||  " & Right("0000" & pYear, 4) & " ||  '000001' ||  " & _
                       " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " & _
                       " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " & _
                       " substr(a.Name || rpad(' ',80,' '),1,80) || " & _
                       " NVL(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then 'C' end  ,'Z') || " & _
                       " NVL(case when  co.descr Like '%Individual%' then 'A' " & _
                       "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " & _
-                      " when  co.descr like '%Central/ State Government%' then 'C' " & _
-                      " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') || " & _
+                      " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " & _
+                      " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') || " & _
                       " to_char(a.OpeningDate,'DD') ||  " & _
                       "   to_char(a.OpeningDate,'MM') ||  " & _
                       "   to_char(a.OpeningDate,'YYYY') || " & _
                       "   'A' || " & _
-                      "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrCashTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrCashTurnOver,'.','') as varchar2(20)))))-19 ) " & _
+                      "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) " & _
                       "as Col1  " & _
                       "from  ARFTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution  " & _
                       "where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno and NVL(a.status,0) <> 9" & _
@@ -301,8 +301,8 @@ Partial Public Class dCashTransfer
                        "   left(isnull(a.Name,'') + space(80),80) + " & _
                        "  isnull(case when  co.descr Like '%Individual%' then 'A' " & _
                        "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " & _
-                       " when  co.descr like '%Central/ State Government%' then 'C' " & _
-                       " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') + " & _
+                       " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " & _
+                       " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') + " & _
                        "  left(isnull(case  a.status" & _
                        " when  1 then 'A'" & _
                        " when 2 then 'I'" & _
