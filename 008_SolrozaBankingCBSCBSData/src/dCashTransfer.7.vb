@@ -316,7 +316,7 @@ Partial Public Class dCashTransfer
                                     " substr(col1,264,8) as csvBdate, " & _
                                     " substr(col1,272,1) as csvGender, " & _
                                     " substr(col1,273,2) as csvNationality, " & _
-                                    " substr(col1,274,1) as csvIdType, " & _
+                                    " substr(col1,275,1) as csvIdType, " & _
                                     " substr(col1,276,10) as csvIdNumber ," & _
                                     " substr(col1,286,20) as csvAuthority ," & _
                                     " substr(col1,306,20) as csvPlace ," & _
@@ -367,7 +367,7 @@ Partial Public Class dCashTransfer
                                         " substring(col1,815,50) as csvEmail , " & _
                                         " substring(col1,865,10) as csvPan , " & _
                                         " substring(col1,875,30) as csvUIN , " & _
-                                        " substring(col1,895,1) as csvGender, " & _
+                                        " substring(col1,905,1) as csvGender, " & _
                                         " substring(col1,906,10) as csvBdate, " & _
                                         " substring(col1,916,1) as csvIdType," & _
                                         "substring(col1,917,20) as csvIdNumber ," & _
@@ -407,7 +407,7 @@ Partial Public Class dCashTransfer
                                         " substring(col1,815,50) as csvEmail , " & _
                                         " substring(col1,865,10) as csvPan , " & _
                                         " substring(col1,875,30) as csvUIN , " & _
-                                        " substring(col1,895,1) as csvGender, " & _
+                                        " substring(col1,905,1) as csvGender, " & _
                                         " substring(col1,906,10) as csvBdate, " & _
                                         " substring(col1,916,1) as csvIdType," & _
                                         "substring(col1,917,20) as csvIdNumber ," & _
