@@ -387,7 +387,7 @@ Partial Public Class dCashTransfer
                     & "  left(isnull('CTL','') + space(3),3) +  " _
                     & " left(isnull(STR('" & Month & "', 2),'') + space(2),2) +  " _
                     & " left(isnull(STR('" & Year & "', 4),'') + space(4),4) +" _
-                    & "  left(isnull('" & ClientName & "','') + space(80),80) +   " _
+                    & "  left(isnull('" & Replace(ClientName, "'", "''") & "','') + space(80),80) +   " _
                     & " left(isnull('D','') + space(1),1) +   " _
                     & " left(isnull(convert(char(7), b.RBICode),'XXXXXXX') + " _
                     & " space(7),(7)) +     " _
