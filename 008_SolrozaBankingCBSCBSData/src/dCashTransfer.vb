@@ -109,7 +109,11 @@ Partial Public Class dCashTransfer
                 ' ... in that order.
                 ExecuteQuery("Insert into CBSTRNTMP (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRN", True, 180)
                 ExecuteQuery("Truncate table CBSTRN", True, 180)
-                ExecuteQuery("Insert into CBSTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                If DBType = DataBaseTypeEnum.Oracle Then
+                    ExecuteQuery("Insert into CBSTRN (Auto,AcNo,Col1,TrnDate) select Rownum,AcNo,Col1,TrnDate from (select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto)", True, 180)
+                Else
+                    ExecuteQuery("Insert into CBSTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                End If
                 DeleteDummyTable("CBSTRNTMP")
                 GoTo ReadTempTable
             End If
@@ -137,7 +141,7 @@ Partial Public Class dCashTransfer
 
                 If fyear = tyear And fmonth = tmonth Then
                     tableName = GetTrnMonthTableName(pFDate, True)
-                ElseIf Not fyear = tyear OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
+                ElseIf Not fyear = tyear OrElse Not fmonth = tmonth OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
                     ' Exists may have some other table name. Hence it is dropped here specifically.
                     Try
                         Call DropTableExist("tmptable", True)
@@ -175,11 +179,11 @@ Partial Public Class dCashTransfer
 
                     Select Case DBType
                         Case DataBaseTypeEnum.Oracle
-                            ' Only crdr codes below 4 are copied into tmptable.
-                            ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4 " & _
+                            ' Only the crdr codes selected by CR and CR_T are copied into tmptable.
+                            ExecuteQuery("Create table tmptable as select * from CashTrnView where (crdr " & CR & " or crdr in " & CR_T & ") " & _
                                      " and acno between " & pFAcno & " and " & pTAcno, True, 180)
                         Case DataBaseTypeEnum.SQLSERVER
-                            ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4 " & _
+                            ExecuteQuery("Select * into tmptable  from CashTrnView where (crdr " & CR & " or crdr in " & CR_T & ") " & _
                                      " and acno between " & pFAcno & " and " & pTAcno, True, 180)
                             ' These indexes serve the repeated lookups by trndate, acno and
                             ' type/status in the export query.
@@ -210,7 +214,7 @@ Partial Public Class dCashTransfer
                          " to_char(x.trndate,'YYYY') ||   " & _
                          " 'C' || " & _
                          "     NVL(case  when  x.crdr < 4 then 'C' end ,'D') || " & _
-                         " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) || " & _
+                         " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) || " & _
                          " substr(x.CurrencyCode || rpad(' ',3,' '),1,3) || " & _
                          " 'X' ||     " & _
                          "   substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate " & _
@@ -299,7 +303,7 @@ Partial Public Class dCashTransfer
                          " to_char(x.trndate,'YYYY') ||   " & _
                          " 'C' || " & _
                          "     NVL(case  when  x.crdr < 4 then 'C' end ,'D') || " & _
-                         " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) || " & _
+                         " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) || " & _
                          " substr(x.CurrencyCode || rpad(' ',3,' '),1,3) || " & _
                          " 'X' ||     " & _
                          "   substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate " & _
@@ -347,7 +351,7 @@ ReadTempTable:
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' The CSV columns cut Col1 at the same positions as the layout above. Commas
                 ' in the particulars become spaces so they cannot split a CSV field.
-                dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn,substr('000000' + to_char(Auto),1,6) as csvCol2Auto, " & _
+                dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn,substr('000000' || to_char(Auto),-6) as csvCol2Auto, " & _
                 " substr(col1,10,7) as csvCol3BsrCode, " & _
                 " substr(col1,17,20) as csvCol4AcNo, " & _
                 " substr(col1,37,20) as csvCol5Auto, " & _
