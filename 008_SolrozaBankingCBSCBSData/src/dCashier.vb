@@ -172,9 +172,9 @@ Public Class dCashier
         Dim qurstring As String
         Try
             qurstring = "Select u.code,u.alphacode," & GetIsNullForSQL() & "(c.code,0) as CashierCode,c.currencycode" _
-                        & " from Users u left outer join  Cashier c on u.code = c.code " _
+                        & " from Users u left outer join  Cashier c on u.code = c.code and c.BranchCode = u.BranchCode " _
                         & "where u.BranchCode=" & pBranchId _
-                        & "  and c.BranchCode = u.BranchCode and u.cashiertype > 0" _
+                        & "  and u.cashiertype > 0" _
                         & " and (UPPER(c.currencycode)='" & pCurrencyCode.Trim().ToUpper().Replace("'", "''") & "' or c.currencycode is null) "
 
             Return OpenDataTable(qurstring, TableName)
