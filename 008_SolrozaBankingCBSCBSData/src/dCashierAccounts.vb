@@ -58,10 +58,12 @@ Public Class dCashierAccounts: Inherits DataCommon
         Try
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 For Each dRow As DataRow In dt.Rows
-                    ' On Sybase every row in dt, whatever its row state, gets its Auto value from
+                    ' On Sybase every newly added row in dt gets its Auto value from
                     ' GetNextAutoNo before saving. Other database types keep whatever Auto the row
                     ' already holds.
-                    dRow("Auto") = GetNextAutoNo(TableName)
+                    If dRow.RowState = DataRowState.Added Then
+                        dRow("Auto") = GetNextAutoNo(TableName)
+                    End If
                 Next
             End If
 
@@ -109,7 +111,7 @@ Public Class dCashierAccounts: Inherits DataCommon
     Public Function GetRecordForDisplay() As DataTable
         Try
             ' A NULL status counts as 0, so only rows with status exactly 2 are listed.
-            Dim strSQL As String = " Select a.Auto,b.AlphaCode as CashierCode,a.BranchCode  ,a.CurrencyCode ,a.TellerGLACNo,a.CashierId as TellerGLAcNo from CashierAccounts a  ,users b  where a.CashierId = b.Code and " & GetIsNullForSQL() & "(a.status,0) = 2 "
+            Dim strSQL As String = " Select a.Auto,b.AlphaCode as CashierCode,a.BranchCode  ,a.CurrencyCode ,a.TellerGLACNo,a.CashierId as CashierId from CashierAccounts a  ,users b  where a.CashierId = b.Code and " & GetIsNullForSQL() & "(a.status,0) = 2 "
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecordForDisplay", gModuleName, True)
