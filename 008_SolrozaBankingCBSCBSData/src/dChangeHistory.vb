@@ -411,7 +411,7 @@ Public Class dChangeHistory
     Public Function GetListByBatchIdForReversal(ByVal pBatchNo As Integer, ByVal pBranchId As Integer, Optional ByRef pAcno As Object = Nothing, Optional ByRef pSecondId As Object = Nothing, Optional ByRef pFirstId As Object = Nothing, Optional ByRef pTableID As Object = Nothing, Optional ByVal pBatchId As String = "") As DataTable
         Dim sSQL As String
         Try
-            sSQL = "Select H.OldValue,H.NewValue,H.FieldCode,t.FieldName from ChangeHistory  H,tableandfieldnames T Where T.TableNumber = H.TableCode And T.FieldNumber = H.FieldCode And H.BranchCode=" & pBranchId & " And H.BatchId=" & pBatchNo
+            sSQL = "Select H.OldValue,H.NewValue,H.FieldCode,t.FieldName from ChangeHistory  H,tableandfieldnames T Where T.TableNumber = H.TableCode And T.FieldNumber = H.FieldCode And H.BranchCode=" & pBranchId
             If (pBatchId & "").Trim <> "" Then
                 sSQL = sSQL & " And H.BatchId in (" & SqlNumberList(pBatchId) & ")"
             Else
@@ -883,7 +883,7 @@ Public Class dChangeHistory
                     strData.Append(" and a.branchcode = " & pBranchId)
                 End If
 
-                strData.Append(" and h.tablecode in( " & pTableCode & ") and a.branchcode = " & pBranchId)
+                strData.Append(" and h.tablecode in( " & pTableCode & ")")
 
                 ' After a UNION the Oracle sort can only name output columns, hence the aliases
                 ' acn and Corrdate here, while the single-query branch below sorts by h.* names.
@@ -1807,7 +1807,7 @@ Public Class dChangeHistory
             ' OldValue/NewValue is level N's right. For example, OldValue "1011" at level 2 gives
             ' "0".
             sSQL = " select " & pShowLocatoinRights & " as ShowLocationRights, c.CorrDate,c.CorrsysDate,u.alphacode, c.BatchId,c.fieldcode,m.code as MenuCode," & _
-                            "l.code as LevelCode,m.functionname,l.descr,substr(c.OldValue,l.code,1) as voldright,substr(c.NewValue,l.code,1) vnewright ," & _
+                            "l.code as LevelCode,m.functionname,l.descr," & substrSql & "(c.OldValue,l.code,1) as voldright," & substrSql & "(c.NewValue,l.code,1) vnewright ," & _
                             " case when c.FieldCode=14 and " & substrSql & "(c.OldValue,1,1)<>" & substrSql & "(c.NewValue,1,1) then " & substrSql & "(c.OldValue,1,1)" & _
                             " else null end as vType1,case when c.FieldCode=14 and " & substrSql & "(c.OldValue,2,1)<>" & substrSql & "(c.NewValue,2,1) then " & substrSql & "(c.OldValue,2,1)" & _
                             " else null end as vType2,case when c.FieldCode=14 and " & substrSql & "(c.OldValue,3,1)<>" & substrSql & "(c.NewValue,3,1) then " & substrSql & "(c.OldValue,3,1)" & _
