@@ -198,7 +198,7 @@ Public Class dChargeCalc
             ElseIf pGrpCode = ChgGroupEnum.StopPayment Then
                 StrSql = " Select StopPaymentCharges "
             End If
-            StrSql = StrSql & " from accountmaster   where pacno = " & pAcno
+            StrSql = StrSql & " from accountmaster   where acno = " & pAcno
             GetAcNoSubPattern = OpenDataTable(StrSql, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetAcNoSubPattern", gModuleName, True)
@@ -372,6 +372,7 @@ Public Class dChargeCalc
                 End If
             End If
             If vDtBnkWrkDt = pStartDate And vDtBnkWrkDt = pEndDate Then
+                GetNoOfDaysBelowMinAmt = pEntcnt
                 Exit Function
             End If
             ' Per-month mode groups by month and year and counts the groups. Example: low balances
@@ -1438,6 +1439,7 @@ Public Class dChargeCalc
                 End If
             End If
             If vDtBnkWrkDt = pStartDate And vDtBnkWrkDt = pEndDate Then
+                GetNoOfDaysBelowMinAmtForSingleVch = pEntcnt
                 Exit Function
             End If
             If pPerMonthChgReq = True Then
@@ -1625,9 +1627,9 @@ Public Class dChargeCalc
                 End If
                 ExecuteQuery(StrSql, False, 180)
             End If
-            ' The month is advanced with the day of month kept, so the loop test compares that day
-            ' against mToDate.
-            mFromDate = DateAdd(DateInterval.Month, 1, mFromDate)
+            ' The next month is entered on its 1st, so the loop test compares that day against
+            ' mToDate.
+            mFromDate = DateAdd(DateInterval.Month, 1, mMonthStart)
         Loop
         ' The working date's transactions are still in dailytransactions, so they are added only
         ' when the window ends on the branch working date.
@@ -1704,9 +1706,9 @@ Public Class dChargeCalc
             ' Each row's period ends at the next row's date for the same account.
             StrSql = "Update " & strTmpTable & " set nexttrndate = (Select min(trndate) from " & strTmpTable & " c  where c.acno = " & strTmpTable & ".acno  and c.trndate > " & strTmpTable & ".trndate) "
             ExecuteQuery(StrSql, False, 180)
-            ' The last row runs to dtUserInputEndDate, and datediff excludes that end day.
-            ' Example: last change on the 28th with end on the 30th gives 2 days.
-            StrSql = "Update " & strTmpTable & " set nexttrndate = '" & dtUserInputEndDate.ToString(SQLDATEFORMAT(False)) & "' where nexttrndate is null"
+            ' The last row runs to the day after dtUserInputEndDate, so the end day counts.
+            ' Example: last change on the 28th with end on the 30th gives 3 days.
+            StrSql = "Update " & strTmpTable & " set nexttrndate = '" & dtUserInputEndDate.AddDays(1).ToString(SQLDATEFORMAT(False)) & "' where nexttrndate is null"
             ExecuteQuery(StrSql, False, 180)
             StrSql = "alter table " & strTmpTable & " add days int,Balance money"
             ExecuteQuery(StrSql, False, 180)
