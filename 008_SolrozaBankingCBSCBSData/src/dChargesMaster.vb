@@ -63,7 +63,11 @@ Public Class dChargesMaster
             ' 15.
             sQuery = "Select max(ChargesNo)+1 from ChargesMaster "
             dt = OpenDataTable(sQuery, TableName, True)
-            AutoNo = CInt(Val(dt.Rows(0).Item(0)))
+            If IsDBNull(dt.Rows(0).Item(0)) Then
+                AutoNo = 1
+            Else
+                AutoNo = CInt(Val(dt.Rows(0).Item(0)))
+            End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AutoNo", gModuleName, True)
         End Try
