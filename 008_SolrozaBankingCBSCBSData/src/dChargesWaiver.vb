@@ -54,7 +54,7 @@ Public Class dChargesWaiver
             Dim strQry As String
             If DBType = DataBaseTypeEnum.SQLSERVER Then
                 ' A null status counts as 0 and is matched the same as 0.
-                strQry = GetSelectQuery("chargeswaiver") + " where acno=" & dblAcNo & " and trndate='" & vTrnDate.ToString(SQLDATEFORMAT(False)) & "' and chargestype=" & iChgType & " and " & GetIsNullForSQL() & "(status,0)=0"
+                strQry = GetSelectQuery("chargeswaiver") + " where acno=" & dblAcNo & " and trndate='" & vTrnDate.ToString(SQLDATEFORMAT(False), System.Globalization.CultureInfo.InvariantCulture) & "' and chargestype=" & iChgType & " and " & GetIsNullForSQL() & "(status,0)=0"
             Else
                 ' RowNum<2 caps the result at one row. The Access branch has no such cap and can
                 ' return several rows.
