@@ -51,7 +51,7 @@ Public Class dChequeBookIndentTrn
                     " Where b.code=" & pBranchCode
             ElseIf pStationaryType = enChqStationaryType.FixedDepositReceipt Then
                 gSQLString = "select " & dbHelper.GetFieldNames("ChequeBookIndentPara", "s") & ", " & _
-                    "(SELECT Sum(case when " & pReceiptNo & " between c.StartingNo and c.EndingNo then c.EndingNo-c.StartingNo-" & pReceiptNo & "+1 else c.EndingNo-c.StartingNo+1 end) " & _
+                    "(SELECT Sum(case when " & pReceiptNo & " between c.StartingNo and c.EndingNo then c.EndingNo-" & pReceiptNo & "+1 else c.EndingNo-c.StartingNo+1 end) " & _
                     " from  FDBranchStock c, branchmaster b " & _
                     " where c.branchcode=" & pBranchCode & _
                     " and c.BranchCode=b.code " & _
@@ -68,7 +68,7 @@ Public Class dChequeBookIndentTrn
                     " Where b.code=" & pBranchCode
             ElseIf pStationaryType = enChqStationaryType.DD Or pStationaryType = enChqStationaryType.PO Then
                 gSQLString = "select " & dbHelper.GetFieldNames("ChequeBookIndentPara", "s") & ", " & _
-                    "(SELECT Sum(case when " & pReceiptNo & " between c.StartingNo and c.EndingNo then c.EndingNo-c.StartingNo-" & pReceiptNo & "+1 else c.EndingNo-c.StartingNo+1 end) " & _
+                    "(SELECT Sum(case when " & pReceiptNo & " between c.StartingNo and c.EndingNo then c.EndingNo-" & pReceiptNo & "+1 else c.EndingNo-c.StartingNo+1 end) " & _
                     " from  DDPOBranchStock c, branchmaster b " & _
                     " where c.branchcode=" & pBranchCode & _
                     " and UPPER(c.DDPOInd)=" & IIf(pStationaryType = enChqStationaryType.DD, 1, 2) & _
