@@ -491,7 +491,7 @@ Public Class dChequeBookStockTrnBr
                 strSubSQL = " and userid=" & lngUserId
             End If
 
-            strSQL = "select auto,userid,status from chequebookstocktrnbr where branchcode=" & lgBranchId & " and series='" & strSeries.Replace("'", "''") & "' and startpage between " & lgStartNo & " and " & lgStartNo + ((intPages * lgNoofBooks) - 1) & " and (isloosecheqbook is null or isloosecheqbook=0) and (status = 0 or status is null) " & strSubSQL
+            strSQL = "select auto,userid,status from chequebookstocktrnbr where branchcode=" & lgBranchId & " and UPPER(series)='" & strSeries.ToUpper().Replace("'", "''") & "' and startpage between " & lgStartNo & " and " & lgStartNo + ((intPages * lgNoofBooks) - 1) & " and (isloosecheqbook is null or isloosecheqbook=0) and (status = 0 or status is null) " & strSubSQL
 
             IsStockAvailableForIssueToCustomer = OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
