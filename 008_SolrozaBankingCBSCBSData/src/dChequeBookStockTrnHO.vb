@@ -474,7 +474,7 @@ Public Class dChequeBookStockTrnHO
         Try
             ' The dispatch date must match exactly. Only books tied to an account, dispatched,
             ' at status 1 and not yet acknowledged or received are listed.
-            strSQL = "select s.auto,a.acno,a.name,s.pages,s.series,s.startpage,s.dispatchthru,s.dispatchregno from accounts a,chequebookstocktrnho s where s.dispatchdate='" & GetDateStringForSQL(vrDispatchDate, False) & "' and (s.acknowledged=0 or s.acknowledged is null) and s.dispatchauthorised=1 and s.acno>0 and s.recby is null and s.recdate is null and s.status=1 and s.acno=a.acno order by a.acno"
+            strSQL = "select s.auto,a.acno,a.name,s.pages,s.series,s.startpage,s.dispatchthru,s.dispatchregno from accounts a,chequebookstocktrnho s where s.dispatchdate='" & GetDateStringForSQL(vrDispatchDate, False) & "' and s.branchcode=" & lgBranchId & " and (s.acknowledged=0 or s.acknowledged is null) and s.dispatchauthorised=1 and s.acno>0 and s.recby is null and s.recdate is null and s.status=1 and s.acno=a.acno order by a.acno"
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetListForAcknowledgement", gModuleName, True)
@@ -529,7 +529,7 @@ Public Class dChequeBookStockTrnHO
                 ' running it again changes nothing.
                 strSQL = "Update ChequeBookStockTrnHo Set IsLooseCheqBook=1 where branchcode=" & lgBranchId & " and pages=" & intPages & " and UPPER(series)='" & strChqSr.ToUpper.Replace("'", "''") & "' and status=1 and startpage between " & lgStartNo & " and " & lgStartNo + (lgNoofBooks * intPages) - 1 & " and (IslooseCheqBook Is Null Or IsLooseCheqBook=0)"
             ElseIf iMark = 2 Then
-                strSQL = "Update ChequeBookStockTrnBr Set IsLooseCheqBook=0 where branchcode=" & lgBranchId & " and pages=" & intPages & " and UPPER(series)='" & strChqSr.ToUpper.Replace("'", "''") & "' and status=1 and startpage between " & lgStartNo & " and " & lgStartNo + (lgNoofBooks * intPages) - 1 & " and (IslooseCheqBook=1)"
+                strSQL = "Update ChequeBookStockTrnHo Set IsLooseCheqBook=0 where branchcode=" & lgBranchId & " and pages=" & intPages & " and UPPER(series)='" & strChqSr.ToUpper.Replace("'", "''") & "' and status=1 and startpage between " & lgStartNo & " and " & lgStartNo + (lgNoofBooks * intPages) - 1 & " and (IslooseCheqBook=1)"
             End If
             ExecuteQuery(strSQL, True, 180)
             Return True
