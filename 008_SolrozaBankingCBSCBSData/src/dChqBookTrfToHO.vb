@@ -34,9 +34,11 @@ Public Class dChqBookTrfToHO
         Try
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 For Each row As DataRow In dt.Rows
-                    ' On Oracle every row in dt takes a new Auto from the sequence before
+                    ' On Oracle every added row in dt takes a new Auto from the sequence before
                     ' saving. Other database types keep whatever Auto the rows already hold.
-                    row("Auto") = GetNextSequenceValue("SEQ_ChqBookTrfToHO")
+                    If row.RowState = DataRowState.Added Then
+                        row("Auto") = GetNextSequenceValue("SEQ_ChqBookTrfToHO")
+                    End If
                 Next
             End If
             Dim status As Boolean = UpdateDataTable(dt, True)
@@ -190,11 +192,18 @@ Public Class dChqBookTrfToHO
                 ' Each head office stock row that matches a transfer row of the batch on
                 ' pages, series, start page and branch has its dispatch and receipt fields
                 ' cleared and its status set back to 0.
-                strSql = "update chequebookstocktrnho set Branchcode = null,dispatchdate=null,dispatchby=null,dispatchauthorised = 0,recdate =null,recby=null,recauthorised =0,status =0" _
-                  & " from ChqBookTrfToHO c,chequebookstocktrnho b" _
-                  & " where c.pages = b.pages and c.series = b.series " _
-                  & "and c.startpageno=b.startpage and c.branchcode =b.branchcode  " _
-                  & "and c.batchid =  " & pBatchid
+                If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
+                    strSql = "update chequebookstocktrnho set Branchcode = null,dispatchdate=null,dispatchby=null,dispatchauthorised = 0,recdate =null,recby=null,recauthorised =0,status =0" _
+                      & " where (pages,series,startpage,branchcode) in " _
+                      & " (select c.pages,c.series,c.startpageno,c.branchcode from ChqBookTrfToHO c " _
+                      & " where c.batchid = " & pBatchid & ") "
+                Else
+                    strSql = "update chequebookstocktrnho set Branchcode = null,dispatchdate=null,dispatchby=null,dispatchauthorised = 0,recdate =null,recby=null,recauthorised =0,status =0" _
+                      & " from ChqBookTrfToHO c,chequebookstocktrnho b" _
+                      & " where c.pages = b.pages and c.series = b.series " _
+                      & "and c.startpageno=b.startpage and c.branchcode =b.branchcode  " _
+                      & "and c.batchid =  " & pBatchid
+                End If
                 ExecuteQuery(strSql, True, 180)
 
 
