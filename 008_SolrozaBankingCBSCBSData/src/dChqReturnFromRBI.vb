@@ -7,7 +7,7 @@ Imports VB = Microsoft.VisualBasic
 ''' </summary>
 Public Class dChqReturnFromRBI
     Inherits DataCommon
-    Const TableName As String = "ChequePaid"
+    Const TableName As String = "ChqReturnFromRBI"
     Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dChqReturnFromRBI"
     Public Function GetRecord(ByVal pAuto As Integer, ByVal pTrnDate As Date, ByVal pBranchCode As Integer, Optional ByRef sQuery As String = "", Optional ByVal dt As DataTable = Nothing) As DataTable
         Dim SQL As String
@@ -31,7 +31,7 @@ Public Class dChqReturnFromRBI
         Try
             ' One lookup per call. Added rows are numbered consecutively from that value, and
             ' other rows keep their Auto.
-            nxt = GetNextAutoNo(TableName)
+            nxt = GetNextAutoNo("ChqReturnFromRBI")
             For Each dr In dt.Rows
                 If dr.RowState = DataRowState.Added Then
                     dr("Auto") = nxt
