@@ -111,6 +111,8 @@ Partial Public Class dClearingTransactions
                         ClauseString = ClauseString & ")"
                     End If
                 Next
+            Else
+                ClauseString = ClauseString & "1=1)"
             End If
 
             'ClgHouse Processing
@@ -313,7 +315,7 @@ Partial Public Class dClearingTransactions
             ' returns rows posted with that value that are already linked to a clearing
             ' transaction.
             If isAutho = 0 Then
-                Dt = OpenDataTable("SELECT * FROM ClearingSlipBooking WHERE ISNULL(IsPosted,0) = 0 AND BatchAuto=" & BatchAuto & " AND BranchCode=" & BranchCode, "ClearingSlipBooking", True)
+                Dt = OpenDataTable("SELECT * FROM ClearingSlipBooking WHERE " & GetIsNullForSQL() & "(IsPosted,0) = 0 AND BatchAuto=" & BatchAuto & " AND BranchCode=" & BranchCode, "ClearingSlipBooking", True)
             Else
                 Dt = OpenDataTable(dbHelper.GetSelectQuery("ClearingSlipBooking") & " WHERE " & GetIsNullForSQL() & "(IsPosted,0) = " & isAutho & " AND BatchAuto=" & BatchAuto & " AND BranchCode=" & BranchCode & " and clgauto is not null ", "ClearingSlipBooking", True)
             End If
