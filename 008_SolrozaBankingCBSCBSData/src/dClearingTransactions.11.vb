@@ -43,8 +43,8 @@ Partial Public Class dClearingTransactions
             sSQL = sSQL & " and c.branchcode in (" & GetNumericInList(pBranchList) & ")"
             strCondition = " and ("
             ' Each entry is "date^clgtype". The list is expected to end with "|", so UBound equals
-            ' the entry count. For example, "d1^6|d2^6|" gives UBound 2, loops over i=0 and 1, and
-            ' closes the bracket after i=1.
+            ' the entry count. For example, "d1^6|d2^6|" gives UBound 2 and loops over i=0 and 1.
+            ' The bracket is closed after the loop.
             Dim vrBkDateClgTpLstArr As Object = Split(vrBkDateClgTpLst, "|")
 
             ' A single entry with no trailing "|" has UBound 0, so the loop is forced to run once.
@@ -68,15 +68,17 @@ Partial Public Class dClearingTransactions
                 ' type are passed over.
                 If strClgTypeLotCondn(1) = 6 Then
 
-                    strCondition = strCondition & "(c.trndate='" & GetDateStringForSQL(strClgTypeLotCondn(0)) & "'" & " and c.clgtype=" & strClgTypeLotCondn(1) & iLotNo & ") "
-                    If i <> UBound(vrBkDateClgTpLstArr) - 1 Then
+                    If strCondition <> " and (" Then
                         strCondition = strCondition & " or "
-                    Else
-                        strCondition = strCondition & ")"
                     End If
+                    strCondition = strCondition & "(c.trndate='" & GetDateStringForSQL(strClgTypeLotCondn(0)) & "'" & " and c.clgtype=" & strClgTypeLotCondn(1) & iLotNo & ") "
                 End If
 
             Next
+            If strCondition = " and (" Then
+                strCondition = strCondition & "1=0"
+            End If
+            strCondition = strCondition & ")"
 
             ' Independently of the per-entry lots, every lot in strLots also limits the whole
             ' result.
