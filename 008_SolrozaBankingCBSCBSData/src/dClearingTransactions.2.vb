@@ -109,6 +109,11 @@ Partial Public Class dClearingTransactions
                     Else
                         dblAutoNo = GetNextClgAutoBySP(BCode, Dt)
                     End If
+                    For j As Integer = 0 To i - 1
+                        If rs.Rows(j).RowState = DataRowState.Added AndAlso rs.Rows(j)("BranchCode") = BCode AndAlso rs.Rows(j)("TrnDate") = Dt AndAlso rs.Rows(j)("Auto") >= dblAutoNo Then
+                            dblAutoNo = rs.Rows(j)("Auto") + 1
+                        End If
+                    Next
                     rs.Rows(i)("Auto") = dblAutoNo
                 End If
             Next
@@ -144,7 +149,7 @@ Partial Public Class dClearingTransactions
             End If
             ' Auto restarts for every BranchCode and TrnDate pair, so Auto is unique only together
             ' with those two columns.
-            lgQuery = "select " & GetIsNullForSQL & "(max(AUTO),0)+ 1 as NewValue from clearingtransactions where BranchCode = " & BranchID & " and " & _
+            lgQuery = "select max(AUTO)+ 1 as NewValue from clearingtransactions where BranchCode = " & BranchID & " and " & _
         "trndate = '" & GetDateStringForSQL(TrnDate, False) & "'" & lgQuery
 
             rsCold = OpenDataTable(lgQuery, TableName, True)
@@ -244,7 +249,7 @@ Partial Public Class dClearingTransactions
                 End If
             ElseIf EnForPosting_Cr = ClearingPostCreditEnum.UnPosting_Cr Then
                 If pClgType = 6 Then
-                    SSQL = SSQL & " and " & GetIsNullForSQL() & "(status,0)=0 and returnindicator=1"
+                    SSQL = SSQL & " and " & GetIsNullForSQL() & "(status,0)=2 and returnindicator=1"
                 Else
                     SSQL = SSQL & " and " & GetIsNullForSQL() & "(status,0)=2 and (returnindicator=0 or returnindicator is null)"
                 End If
@@ -254,9 +259,9 @@ Partial Public Class dClearingTransactions
             If blnIsEnableHomeClearing = True Then
 
                 If bytHomeLocal = 1 Then
-                    SSQL = SSQL & "and  clearingtransactions.BankCode in(select code from clearingbanks where " & GetIsNullForSQL() & "(IsSelfBank,0)=1)"
+                    SSQL = SSQL & "and  " & IIf(blnIsClgThroughServiceBranch, "c", "clearingtransactions") & ".BankCode in(select code from clearingbanks where " & GetIsNullForSQL() & "(IsSelfBank,0)=1)"
                 Else
-                    SSQL = SSQL & "and  clearingtransactions.BankCode not in(select code from clearingbanks where " & GetIsNullForSQL() & "(IsSelfBank,0)=1)"
+                    SSQL = SSQL & "and  " & IIf(blnIsClgThroughServiceBranch, "c", "clearingtransactions") & ".BankCode not in(select code from clearingbanks where " & GetIsNullForSQL() & "(IsSelfBank,0)=1)"
                 End If
             End If
 
