@@ -250,7 +250,7 @@ Partial Public Class dClearingTransactions
                     For I = 0 To Max - 1
                         ArrRow = Split(ArrTmp(I), "^")
                         sWhere = sWhere & "(c.trndate='" & GetDateStringForSQL(CDate(ArrRow(0)), False) & "'" & " and c.clgtype=" & CShort(Trim(ArrRow(1))) & ") "
-                        If I <> UBound(ArrTmp) - 1 Then
+                        If I <> Max - 1 Then
                             sWhere = sWhere & " or "
                         Else
                             sWhere = sWhere & ")"
