@@ -102,6 +102,7 @@ Partial Public Class dClearingTransactions
             If UBound(arr) = 0 Then iTpCnt = 1 Else iTpCnt = UBound(arr)
 
             For iCtr = 0 To iTpCnt - 1
+                sLotCond = ""
                 If strLots <> "" Then
                     If arrLots.Length > iCtr Then
                         sLotCond = " and  c.lotno = " & arrLots(iCtr)
@@ -137,7 +138,8 @@ Partial Public Class dClearingTransactions
         Dim rstTmp As System.Data.DataTable
         Try
             sSQL = "select lotno,clgtype,count(*),sum(amount) from clearingtransactions c" & _
-                " where clgtype between " & iFrClgTp & " and " & iToClgTp & " and lotdate='" & GetDateStringForSQL(CDate(vrLotDate), False) & "' and " & GetIsNullForSQL() & _
+                " where ( c.branchcode=" & lgBranchId & " or c.BranchCode in(select Code from BranchMaster where ServiceBranchCode=" & lgBranchId & "))" & _
+                " and clgtype between " & iFrClgTp & " and " & iToClgTp & " and lotdate='" & GetDateStringForSQL(CDate(vrLotDate), False) & "' and " & GetIsNullForSQL() & _
                 "(status,0)=0 and authorised=1 and crdr=2 and c.locktrn=0 and (c.returnindicator=0 or c.returnindicator is null)" & _
                 " group by lotno,clgtype,lotdate" & _
                 " order by lotno "
@@ -230,7 +232,8 @@ Partial Public Class dClearingTransactions
 
             If intClgTp <> 99 Then sSQL.Append(" and c.clgtype=" & intClgTp)
 
-            sSQL.Append("  and c.BranchCode = " & BranchCode & " group by c.branchcode,c.trndate,c.clgtype,b.name")
+            If BranchCode <> 0 Then sSQL.Append("  and c.BranchCode = " & BranchCode)
+            sSQL.Append(" group by c.branchcode,c.trndate,c.clgtype,b.name")
 
             sSQL.Append(" order by c.branchcode,c.trndate,c.clgtype")
 
