@@ -169,8 +169,8 @@ Partial Public Class dClearingTransactions
                 ' not match. The outer "A.Acno in (...)" repeats the same filter so that only
                 ' accounts with qualifying items are touched.
                 sSql1 = " update AccountMaster A set (A.ClearBalance,A.PendingClg) = " & _
-                        " (Select Sum(c.Amount) + sum(A.ClearBalance) as ClearBalance," & _
-                        " sum(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
+                        " (Select Sum(c.Amount) + max(A.ClearBalance) as ClearBalance," & _
+                        " max(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
                         " From ClearingTransactions c " & _
                         " Where c.BranchCode = " & pBranchId & _
                         " And c.TrnDate='" & GetDateStringForSQL(pTrnDate, False) & "'" & _
@@ -199,8 +199,8 @@ Partial Public Class dClearingTransactions
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 sSql1 = " update GLPL A set (A.ClearBalance,A.PendingClg) = " & _
-                        " (Select Sum(c.Amount) + sum(A.ClearBalance) as ClearBalance," & _
-                        " sum(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
+                        " (Select Sum(c.Amount) + max(A.ClearBalance) as ClearBalance," & _
+                        " max(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
                         " From ClearingTransactions c " & _
                         " Where c.BranchCode = " & pBranchId & _
                         " And c.TrnDate='" & GetDateStringForSQL(pTrnDate, False) & "'" & _
