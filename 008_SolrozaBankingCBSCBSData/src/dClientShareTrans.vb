@@ -17,7 +17,7 @@ Public Class dClientShareTrans
     Public Function GetRecord(ByVal pAuto As Integer, ByVal mTrnDate As Object, Optional ByVal strSQL As String = "") As DataTable
         Try
             Dim sSql As String
-            If IsNothing(strSQL) Or strSQL <> "" Then
+            If Not IsNothing(strSQL) AndAlso strSQL <> "" Then
                 sSql = strSQL
             Else
                 sSql = GetSelectQuery(TableName) & " where Auto = " & pAuto & " and TrnDate ='" & GetDateStringForSQL(mTrnDate, False) & "'"
@@ -86,7 +86,7 @@ Public Class dClientShareTrans
             ' DP id and script are matched upper-cased, and the insert stores them trimmed and
             ' upper-cased, so later lookups match whatever case callers pass. Quotes are doubled
             ' to keep them inside the SQL literals.
-            Dim strSQL As String = GetSelectQuery("ClientStockOpBal") & " where UPPER(Dpid)='" & mDpId.ToUpper.Replace("'", "''") & "' and ClientId = " & _
+            Dim strSQL As String = GetSelectQuery("ClientStockOpBal") & " where UPPER(Dpid)='" & mDpId.Trim.ToUpper.Replace("'", "''") & "' and ClientId = " & _
                         mClientId & " and TrnDate='" & GetDateStringForSQL(mTrnDate, False) & _
                         "' and UPPER(ScriptCode) ='" & ScriptCode.Trim.ToUpper.Replace("'", "''") & "'"
             dtResult = OpenDataTable(strSQL, TableName, True)
@@ -96,6 +96,7 @@ Public Class dClientShareTrans
                     mQty & ")"
                 ExecuteQuery(strSQL, True, 180)
             End If
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetNextBatchNo", gModuleName, True)
         Finally
