@@ -74,8 +74,8 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
                 Exit Function
             End If
             Dim strsql As String = " select  Auto,DailyAuto,CommemoCode,BranchCode,TrnDate,NoOfUnits,Amount,IncomeAmount " & _
-                                   " from CommemoCustIsuueTrn where " & GetIsNullForSQL() & "(Status) = 0 and " _
-                                   & GetIsNullForSQL() & "(Authorised) = 0 "
+                                   " from CommemoCustIsuueTrn where " & GetIsNullForSQL() & "(Status,0) = 0 and " _
+                                   & GetIsNullForSQL() & "(Authorised,0) = 0 "
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
