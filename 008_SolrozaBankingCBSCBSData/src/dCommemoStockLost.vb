@@ -101,10 +101,11 @@ Public Class dCommemoStockLost : Inherits DataCommon
                 End If
             End If
             ' Unlike the inward lists, there is no indicator filter. Every unauthorised
-            ' lost-stock entry with status 0 qualifies.
+            ' lost-stock entry of the branch with status 0 qualifies.
             strsql = " select c.Auto,c.CommemoCode,c.BranchCode,c.TrnDate,c.NoOfUnits,u.AlphaCode as Opr,c.EntryNode " & _
                       " from CommemoStockLost c LEFT OUTER JOIN Users u ON c.Opr = u.Code " & _
-                      "   Where " & GetIsNullForSQL() & "(c.Status,0) = 0 and " & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & strCriteria
+                      "   Where " & GetIsNullForSQL() & "(c.Status,0) = 0 and " & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & _
+                      " and c.BranchCode = " & pBranchCode & " " & strCriteria
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
