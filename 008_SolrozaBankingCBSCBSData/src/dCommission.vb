@@ -195,6 +195,7 @@ Public Class dCommission
                                 ' gives 20 and Round 0.25 gives 4. A zero or null Round skips
                                 ' rounding.
                                 dblDivider = Fix(100 / (dblRound * 100))
+                                If dblDivider = 0 Then dblDivider = 1 / dblRound
                                 ' Adds half a step and truncates, which rounds to the nearest
                                 ' Round step. For 12.34 with Round 0.05: (12.34 + 0.025) * 20 =
                                 ' 247.3, truncated to 247, then divided by 20 gives 12.35.
@@ -202,7 +203,7 @@ Public Class dCommission
                                 crTempCharges = crTempCharges / dblDivider
                                 crCharges += crTempCharges
                             Else
-                                crCharges = crTempCharges
+                                crCharges += crTempCharges
                             End If
                         End If
                     Else
@@ -222,6 +223,7 @@ Public Class dCommission
                             crTempCharges = crTempCharges * crPercentage / 100.0
                             If dblRound Then
                                 dblDivider = Fix(100 / (dblRound * 100))
+                                If dblDivider = 0 Then dblDivider = 1 / dblRound
                                 crTempCharges = Fix((crTempCharges + (dblRound / 2)) * dblDivider)
                                 crTempCharges = crTempCharges / dblDivider
                                 crCharges += crTempCharges
