@@ -49,8 +49,8 @@ Public Class dConsortiumMeetingDtl
     Public Function GetList(ByVal pAcno As Double) As DataTable
         Try
             Dim sSql As String
-            ' The query has no filter, so every meeting row is returned, ordered by Auto.
-            sSql = "Select * from ConsortiumMeetingDtl order by Auto"
+            ' Meeting rows of the given account are returned, ordered by Auto.
+            sSql = "Select * from ConsortiumMeetingDtl where Acno = " & pAcno & " order by Auto"
 
             Return OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
