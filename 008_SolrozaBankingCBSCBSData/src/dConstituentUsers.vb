@@ -53,8 +53,8 @@ Public Class dConstituentUsers : Inherits DataCommon
     Public Function IsDuplicate(ByVal pConstBank As Short, ByVal pUserID As String) As Boolean
         Dim dtTempTable As New DataTable
         Try
-            ' Uses the default GetRecord, so only authorised users are counted as duplicates.
-            dtTempTable = GetRecord(pConstBank, pUserID)
+            ' Includes users who are not yet authorised, so pending users are counted as duplicates.
+            dtTempTable = GetRecord(pConstBank, pUserID, True)
             ' Under Option Strict Off a non-zero row count reads as True. With no rows the
             ' function falls through and returns False.
             If dtTempTable.Rows.Count Then Return True
