@@ -22,7 +22,7 @@ Public Class dCotMaster
     Public Function GetRecord(ByVal pOrgBranchCode As Integer, ByVal pRespBranchCode As Integer, Optional ByVal sQuery As String = "") As DataTable
         Try
             If sQuery.Trim() = "" Then
-                sQuery = GetSelectQuery("cotmaster") & " where OrgBranchCode = " & pOrgBranchCode & " and RespBranchCoe = " & pRespBranchCode
+                sQuery = GetSelectQuery("cotmaster") & " where OrgBranchCode = " & pOrgBranchCode & " and RespBranchCode = " & pRespBranchCode
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
