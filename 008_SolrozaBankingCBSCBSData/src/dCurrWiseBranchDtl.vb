@@ -29,11 +29,10 @@ Public Class dCurrWiseBranchDtl
 
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
-            ' Failures are not rethrown here, unlike GetRecord. The caller sees only False, with
-            ' no error detail.
+            ' Failures are rethrown with error detail, as in GetRecord.
             InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
-            InsertUpdateRecord = False
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
 End Class
