@@ -137,7 +137,7 @@ Public Class dCurrency
             dt = OpenDataTable(sSQL, "", True)
 
             If dt Is Nothing OrElse dt.Rows.Count = 0 Then
-                dt = GetList(True)
+                dt = GetList(False)
             End If
 
             Return dt
@@ -215,9 +215,9 @@ Public Class dCurrency
                 currModLog = " SEQ_CurrencyModificationLog.nextval, " + currModLog
             End If
 
-            ExecuteQuery(" insert into CurrencyModificationLog values (" + currModLog + ")", True, 180)
+            Return ExecuteQuery(" insert into CurrencyModificationLog values (" + currModLog + ")", True, 180)
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "InsertIntoCurrecnyModificationLog", gModuleName, True)
         End Try
     End Function
     Function InsertIntoCurrencyRateImport(ByVal Auto As Long, _
