@@ -85,9 +85,8 @@ Public Class dCurrencyChestTrans
             End If
             Return OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
-            ' Any error returns Nothing instead of raising, so callers must check for Nothing
-            ' before reading rows.
-            Return Nothing
+            ' Any error is raised to the caller.
+            Throw LANVOVEXError(ex, "GetRecord", gModuleName, True)
         End Try
 
     End Function
@@ -109,6 +108,7 @@ Public Class dCurrencyChestTrans
                 ExecuteQuery(SQLstring, True, 180)
                 iAuto = iAuto + 1
             Next
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
@@ -164,8 +164,10 @@ Public Class dCurrencyChestTrans
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ' Oracle has no UPDATE ... FROM, so here the new count comes from a
                     ' subquery. Other databases use the joined UPDATE form.
-                    SQLstring = " update bimbmaster set NoofNotes = (select NVL(NoofNotes,0) +  c.notes " & _
-                                " from  bimbmaster b,currencychesttrans c,currencychestMast m where b.auto=c.bimbno   and m.Chestauto = " & bmChestauto & _
+                    SQLstring = " update bimbmaster b set NoofNotes = NVL(b.NoofNotes,0) + (select sum(c.notes) " & _
+                                " from  currencychesttrans c,currencychestMast m where b.auto=c.bimbno   and m.Chestauto = " & bmChestauto & _
+                                " and c.chestAuto=m.ChestAuto and m.indicator = 1) " & _
+                                " where b.auto in (select c.bimbno from currencychesttrans c,currencychestMast m where m.Chestauto = " & bmChestauto & _
                                 " and c.chestAuto=m.ChestAuto and m.indicator = 1) "
                 Else
                     SQLstring = " update bimbmaster set NoofNotes = isnull(NoofNotes,0) +  c.notes " & _
@@ -189,7 +191,8 @@ Public Class dCurrencyChestTrans
                                         " (select NVL(c.C1,0) + NVL(m.c1,0) as C1,NVL(c.C2,0) + NVL(m.c2,0) as C2,NVL(c.C5,0) + NVL(m.c5,0) as C5," & _
                                         " NVL(c.C10,0) + NVL(m.c10,0) as C10,NVL(c.cother,0) + NVL(m.cother,0) as cother,NVL(c.cothamt,0) + NVL(m.cotherAmt,0) as cothAmt" & _
                                         " from currencychestMast m,Coinmaster c   where m.Chestauto = " & bmChestauto & _
-                                        " And m.indicator = 1 ) "
+                                        " And m.indicator = 1 ) " & _
+                                        " where exists (select 1 from currencychestMast m where m.Chestauto = " & bmChestauto & " and m.indicator = 1) "
                 Else
                     SQLstring = " update coinmaster  set C1= isnull(c.C1,0) + isnull(m.c1,0),C2= isnull(c.C2,0) + isnull(m.c2,0)," & _
                                         "C5 = isnull(c.C5,0) + isnull(m.c5,0),  C10= isnull(c.C10,0) + isnull(m.c10,0)," & _
@@ -201,9 +204,11 @@ Public Class dCurrencyChestTrans
                 ExecuteQuery(SQLstring, True, 180)
             Else
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    SQLstring = " update bimbmaster set NoofNotes = (select NVL(NoofNotes,0) -  c.notes " & _
-                                " from  bimbmaster b,currencychesttrans c,currencychestMast m where b.auto=c.bimbno   and m.Chestauto = " & bmChestauto & _
-                                " and c.chestAuto=m.ChestAuto and m.indicator = 2 ) "
+                    SQLstring = " update bimbmaster b set NoofNotes = NVL(b.NoofNotes,0) - (select sum(c.notes) " & _
+                                " from  currencychesttrans c,currencychestMast m where b.auto=c.bimbno   and m.Chestauto = " & bmChestauto & _
+                                " and c.chestAuto=m.ChestAuto and m.indicator = 2 ) " & _
+                                " where b.auto in (select c.bimbno from currencychesttrans c,currencychestMast m where m.Chestauto = " & bmChestauto & _
+                                " and c.chestAuto=m.ChestAuto and m.indicator = 2) "
                 Else
                     SQLstring = " update bimbmaster set NoofNotes = isnull(NoofNotes,0) -  c.notes " & _
                                 " from  bimbmaster b,currencychesttrans c,currencychestMast m where b.auto=c.bimbno   and m.Chestauto = " & bmChestauto & _
@@ -212,12 +217,13 @@ Public Class dCurrencyChestTrans
                 ExecuteQuery(SQLstring, True, 180)
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     SQLstring = " update coinmaster  set (C1,C2,C5,C10,cOther,cothAmt) = ( " & _
-                    " select c.C1 - m.c1 as C1,c.C2 - m.c2 as C2,c.C5 - m.c5 as C5, c.C10 - m.c10 as C10,c.cother - m.cother as cother," & _
-                    "c.cothamt - m.cotherAmt as cothamt  from currencychestMast m,Coinmaster c   where m.Chestauto = " & bmChestauto & _
-                    " And m.indicator = 2) "
+                    " select NVL(c.C1,0) - NVL(m.c1,0) as C1,NVL(c.C2,0) - NVL(m.c2,0) as C2,NVL(c.C5,0) - NVL(m.c5,0) as C5, NVL(c.C10,0) - NVL(m.c10,0) as C10,NVL(c.cother,0) - NVL(m.cother,0) as cother," & _
+                    "NVL(c.cothamt,0) - NVL(m.cotherAmt,0) as cothamt  from currencychestMast m,Coinmaster c   where m.Chestauto = " & bmChestauto & _
+                    " And m.indicator = 2) " & _
+                    " where exists (select 1 from currencychestMast m where m.Chestauto = " & bmChestauto & " and m.indicator = 2) "
                 Else
-                    SQLstring = " update coinmaster  set C1= c.C1 - m.c1,C2= c.C2 - m.c2,C5= c.C5 - m.c5,  C10= c.C10 - m.c10," & _
-                    "cOther = c.cother - m.cother,cothAmt = c.cothamt - m.cotherAmt  from currencychestMast m,Coinmaster c   where(m.Chestauto = " & bmChestauto & _
+                    SQLstring = " update coinmaster  set C1= isnull(c.C1,0) - isnull(m.c1,0),C2= isnull(c.C2,0) - isnull(m.c2,0),C5= isnull(c.C5,0) - isnull(m.c5,0),  C10= isnull(c.C10,0) - isnull(m.c10,0)," & _
+                    "cOther = isnull(c.cother,0) - isnull(m.cother,0),cothAmt = isnull(c.cothamt,0) - isnull(m.cotherAmt,0)  from currencychestMast m,Coinmaster c   where(m.Chestauto = " & bmChestauto & _
                     " And m.indicator = 2) "
                 End If
                 ExecuteQuery(SQLstring, True, 180)
