@@ -170,7 +170,8 @@ Public Class dCurrencyParameters
                 End If
 
             End If
-            Return ExecuteScalar(SQLstring, True)
+            ExecuteScalar(SQLstring, True)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "SaveSuspenseEntryDetails", gModuleName, True)
         End Try
