@@ -48,9 +48,9 @@ Public Class dCurrencyRateParameter
             Dim scp As System.Transactions.TransactionScopeOption
 
             Dim SrNo As Object
-            pVal = pData.Split("|")
+            pVal = pData.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
 
-            If pVal.Length = 0 Then
+            If pVal.Length = 0 OrElse pData.Trim = "" Then
                 pErrorMessage = "No Data Found"
                 Return False
             End If
@@ -177,7 +177,7 @@ Public Class dCurrencyRateParameter
             ' example, with limits 1.00 and 1.30, 1.30 passes and 1.31 fails. A null limit makes
             ' BETWEEN fail.
             Dim sql As String = "SELECT " & GetIsNullForSQL() & "(CODE,'') AS Code  FROM fcurrencyrateparameter " & _
-                                  " where Code = '" & pCurrencyCode.Trim.ToUpper.Replace("'", "''") & "' AND " & pRate & " BETWEEN MINRATE AND MaxRate"
+                                  " where Code = '" & pCurrencyCode.Trim.ToUpper.Replace("'", "''") & "' AND " & pRate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " BETWEEN MINRATE AND MaxRate"
             Dim res As Object = ExecuteScalar(sql, True)
 
             If Not res Is Nothing AndAlso res.ToString.Trim <> "" Then
