@@ -64,7 +64,7 @@ Public Class dCurrencyRatePatternMapping
 
         Try
             ' Only patterns whose status is 0 or null are listed.
-            sMath = "Select distinct Code,Name from FCurrencyRatePattern where isnull(status,0)  = 0"
+            sMath = "Select distinct Code,Name from FCurrencyRatePattern where " & GetIsNullForSQL() & "(status,0)  = 0"
             GetPatternData = OpenDataTable(sMath, "", True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetBranchWiseCashier", gModuleName, True)
