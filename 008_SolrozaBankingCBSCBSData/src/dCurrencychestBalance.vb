@@ -393,7 +393,7 @@ Public Class dCurrencyChestBalance : Inherits DataCommon
                "  Having isnull(sum(Trnamount),0) <> 0   union all  " & _
                "  select 0 as RemiRecOthTotal ,0 as Rc1,0 as Rc2,0 as Rc5,0 as Rc10,0 as Rcother,0 as RcotherAmt,  0 as DepositOwn,0 as Dc1,0 as Dc2,0 as Dc5,0 as Dc10,0 as Dcother,0 as DcotherAmt,  0 as RemiSentOth ,0 as RSc1,0 as RSc2,0 as RSc5,0 as RSc10,0 as RScother,0 as RScotherAmt, " & _
                " 0 as WithOwn ,c.c1 as Wc1,c.c2 as Wc2,c.c5 as Wc5,c.c10 as Wc10,c.cother as Wcother,c.cotherAmt as WcotherAmt  from currencychestmast c,currencychesttrans t  where c.chestauto=t.chestauto and c.ownothr = 1 and indicator = 2   and trndate ='" & pDate.ToString(SQLDATEFORMAT(False)) & "' group by c.c1,c.c2,c.c5,c.c10,c.cother,c.cotherAmt ) z " & _
-               " ,CurrencyChestBalance c group by c.OpBalance,c.pc1,c.pc2,c.pc5,c.pc10,c.pcother "
+               " ,CurrencyChestBalance c where c.TrnDate ='" & pDate.ToString(SQLDATEFORMAT(False)) & "' group by c.OpBalance,c.pc1,c.pc2,c.pc5,c.pc10,c.pcother "
 
 
             ' This feeds the subreport only. The main report uses RepTable.
@@ -421,6 +421,10 @@ Public Class dCurrencyChestBalance : Inherits DataCommon
                 ' For example, user 12 on terminal 3 prints as "12 / 3".
                 CType(rpo.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = pUserID & " / " & pTerminalId
 
+            Else
+                blndata = False
+                DropTableExist(Var, True)
+                Return Nothing
             End If
             ' Dropping the table here does not touch RepTable, because it is already held in
             ' memory.
@@ -433,8 +437,8 @@ Public Class dCurrencyChestBalance : Inherits DataCommon
             Throw LANVOVEXError(ex, "GetCurrencyChestRep", gModuleName, True)
         End Try
 
-        ' This is Nothing only when the work table was empty. Otherwise it is rpo.m_Report,
-        ' whether or not GetReport succeeded.
+        ' This is Nothing when the work table was empty or the report did not load. Otherwise
+        ' it is rpo.m_Report.
         Return rptCalled
     End Function
 
