@@ -16,7 +16,7 @@ Public Class dCustDirRelation
     Public Function GetRecord(ByVal Auto As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
         Try
             Dim mQuery As String
-            If IsNothing(sQuery) Then
+            If IsNothing(sQuery) OrElse CStr(sQuery) = "" Then
                 mQuery = "select * from CustDirRelation where Auto = " & Auto
             Else
                 mQuery = sQuery
