@@ -102,11 +102,12 @@ Public Class dCustScriptBalanceMst : Inherits DataCommon
         Dim sSQL As String
 
         Try
-            ' Unlike GetBalanceForScript, this sum has no Status test. SUM over no rows is
+            ' As in GetBalanceForScript, rows whose Status is 9 are left out. SUM over no rows is
             ' NULL, which returns 0.
             sSQL = "SELECT SUM(Qty) FROM CustPISTransaction WHERE CustomerCode=" & CustomerCode & _
                     " AND UPPER(ScriptCode) = '" & ScriptCode.Trim.ToUpper.Replace("'", "''") & _
-                    "' AND SelPurc=1 AND " & GetIsNullForSQL() & "(Authorised,0)=0 "
+                    "' AND SelPurc=1 AND " & GetIsNullForSQL() & "(Authorised,0)=0 AND " & _
+                    GetIsNullForSQL() & "(Status,0) <> 9 "
 
             sVal = ExecuteScalar(sSQL, True)
 
