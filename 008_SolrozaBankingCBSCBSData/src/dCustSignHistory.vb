@@ -140,9 +140,9 @@ Public Class dCustSignHistory : Inherits DataCommon
 
             blnUseSignServer = True
             ' In this list acno is always 0 and name is always empty.
-            sSQL = "select ch.custno,0 as acno,'' as name,ch.operator as opr,ch.entrynode,ch.auto from custsignhistory ch where " & _
+            sSQL = "select ch.custno,0 as acno,'' as name,ch.operator as opr,ch.entrynode,ch.auto from custsignhistory ch left join users u on ch.operator=u.code where " & _
                    " ch.branchcode=" & pBranchCode & " and " & _
-                   " (ch.authorised=0 or ch.authorised is null)"
+                   " (ch.authorised=0 or ch.authorised is null)" & sQRY
 
             rs = OpenDataTable(sSQL, TableName, True)
 
