@@ -29,12 +29,19 @@ Public Class dCustSignatories : Inherits DataCommon
 
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim blnSuccess As Boolean
+        Dim lastAuto As New System.Collections.Generic.Dictionary(Of Integer, Integer)
         Try
             For Each dr As DataRow In rs.Rows
                 If dr.RowState = DataRowState.Added Then
                     ' Auto is numbered per branch from the stored maximum, so each added row must
                     ' already have BranchCode set.
-                    dr("Auto") = GetNextSignatoriesAuto(dr("BranchCode"))
+                    Dim branch As Integer = CInt(dr("BranchCode"))
+                    If lastAuto.ContainsKey(branch) Then
+                        lastAuto(branch) = lastAuto(branch) + 1
+                    Else
+                        lastAuto(branch) = GetNextSignatoriesAuto(branch)
+                    End If
+                    dr("Auto") = lastAuto(branch)
                 End If
             Next
 
