@@ -41,8 +41,8 @@ Partial Public Class dCustomerAlerts
                 strSQL.Append(" (Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as CellNo, " & _
                                 "(Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as ProviderId ")
             Else
-                strSQL.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " & _
-                              " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                strSQL.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
+                              " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
             End If
 
             ' MAX picks a single language when the customer has several alert parameter rows.
@@ -148,7 +148,8 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
-            'Do Nothing - Error Could be that Customer Cell Number Information is not available
+            'The error is passed on to the caller
+            Throw
         Finally
             If Not dtMain Is Nothing Then
                 dtMain.Rows.Clear()
@@ -288,7 +289,8 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
-            'Do Nothing - Error Could be that Customer Cell Number Information is not available
+            'The error is passed on to the caller
+            Throw
         Finally
             If Not dtMain Is Nothing Then
                 dtMain.Rows.Clear()
