@@ -655,7 +655,7 @@ Public Class dAuthorisation : Inherits DataCommon
                 Case EnumClass.AuthoIDEnum.AccountFreezeAutho
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate" &
-                                   " from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u  where a.lastcorrectionopr=u.code " &
+                                   " from accounts a,users u  where a.lastcorrectionopr=u.code " &
                                    "and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise &
                                    " and a.acno in(select acno from changehistory where authorised=0 and tablecode  =4 and fieldcode = 8 and branchcode = " & BranchID & ") " &
                                    " order by a.acno "
@@ -682,7 +682,7 @@ Public Class dAuthorisation : Inherits DataCommon
                 Case EnumClass.AuthoIDEnum.AccountFreeze_LienAutho
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         strQuery = "select a.acno,a.name,u.alphacode as opr,a.lastcorrectionopr,(select corrdate from changehistory where acno = a.acno and rownum < 2) CorrDate" &
-                                   " from accounts a left outer join changehistory c on a.acno = c.acno and c.authorised <> 1,users u  where a.lastcorrectionopr=u.code " &
+                                   " from accounts a,users u  where a.lastcorrectionopr=u.code " &
                                    "and a.authorised=2 and a.processover=1 and a.branchcode=" & BranchID & strSectionWise &
                                    " and a.acno in(select acno from changehistory where authorised=0 and tablecode  =3 and fieldcode = 5 and branchcode = " & BranchID & ") " &
                                    " order by a.acno "
