@@ -136,7 +136,7 @@ Public Class dBGReceive
         Dim strQuery As String = ""
         Try
             strQuery = "SELECT A.AUTO, A.ACNO, B.NAME, A.REFNO, A.ISSUEBANK, A.AMOUNT, A.ENTRYDATE FROM BGRECEIVE A, " _
-                        & "ACCOUNTS B WHERE A.ACNO = B.ACNO AND A.AUTHORISED = 1 AND A.STATUS = 1 AND " _
+                        & "ACCOUNTS B WHERE A.ACNO = B.ACNO AND A.AUTHORISED = 1 AND A.STATUS = 1 AND A.BRANCHCODE = " & pBranchId & " AND " _
                         & GetIsNullForSQL() & "(DISPATCH,0) = 1 ORDER BY A.AUTO"
 
             Return (OpenDataTable(strQuery, TableName))
