@@ -141,7 +141,7 @@ Public Class dBalanceSheetSubGroupMst
 # Region "Update"
     Public Function RemoveAllIndex(ByVal pSubGroupCode As Int32) As Boolean
         Try
-            Dim sSql As String = "Update BalanceSheetSubGroupMst Set IndexId = Null where Code = " & pSubGroupCode
+            Dim sSql As String = "Update BalanceSheetSubGroupMst Set IndexId = Null where SubGroupCode = " & pSubGroupCode
             ExecuteQuery(sSql, True, 180)
             Return True
         Catch ex As Exception
