@@ -152,7 +152,7 @@ Public Class dBalanceSheetSubGrpEntry
     End Function
     Public Function RemoveAllIndex(ByVal pSubGroupCode As Integer) As Boolean
         Try
-            Dim strQuery As String = "Update BalanceSheetSubGrpEntry Set IndexId = Null where Code = " & pSubGroupCode
+            Dim strQuery As String = "Update BalanceSheetSubGrpEntry Set IndexId = Null where SubGroupCode = " & pSubGroupCode
             ExecuteQuery(strQuery, True, 180)
             RemoveAllIndex = True
         Catch ex As Exception
