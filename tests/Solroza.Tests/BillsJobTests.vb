@@ -482,4 +482,23 @@ Public Class BillsJobTests
             .CurrencyCode = "INR", .Operator_Renamed = 1}
     End Function
 
+    <Fact>
+    Public Sub RejectingPendingBillCollectionsLeavesThePassedOnesPassed()
+        Client.Run(AddressOf BillCollectionScenario)
+    End Sub
+
+    ' A collected bill passed by a second user, then another entered and rejected on the same day.
+    Private Shared Sub BillCollectionScenario()
+        Dim day As Date = #3/3/2027#
+        For Each ref As String In {"J22 BILL 1", "J22 BILL 2"}
+            Dim bill As New bBillCollection With {.BillRefNo = ref, .CustNo = 1, .CustName = "J22 CONSUMER", .UtilityCode = 1,
+                .EntryDate = day, .Amount = 500D, .Operator_Renamed = 1}
+            Assert.True(bill.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            If ref.EndsWith("1") Then Assert.True(New bBillCollection().UpdateUnAutho(2, day, day, day))
+        Next
+        Assert.True(New bBillCollection().RejectRecords(2, day, day, day))
+        Dim bills As DataTable = Rows("select top 2 authorised, status from billcollection order by auto desc")
+        Assert.Equal({0, 9, 1, 0}, {CInt(bills.Rows(0)(0)), CInt(bills.Rows(0)(1)), CInt(bills.Rows(1)(0)), CInt(If(IsDBNull(bills.Rows(1)(1)), 0, bills.Rows(1)(1)))})
+    End Sub
+
 End Class
