@@ -97,12 +97,14 @@ Partial Public Class dBranchDayEnd
                 ' Suffixing the names with the time to the second keeps a fresh name per call.
                 ' With hh, the same clock time in the morning and the afternoon yields the same
                 ' suffix. On SQL Server the # prefix makes the tables local to the session. On
-                ' Oracle they are ordinary tables, and the Finally block drops them.
+                ' Oracle they are ordinary tables shared by all sessions, so their names carry a
+                ' suffix unique to this call, and the Finally block drops them.
                 CBTable1 = "#CB1" & Now.ToString("ddMMyyhhmmss")
                 CBTable2 = "#CB2" & Now.ToString("ddMMyyhhmmss")
             Else
-                CBTable1 = "CB1" & Now.ToString("ddMMyyhhmmss")
-                CBTable2 = "CB2" & Now.ToString("ddMMyyhhmmss")
+                Dim vTblSuffix As String = System.Guid.NewGuid().ToString("N").Substring(0, 20).ToUpper()
+                CBTable1 = "CB1" & vTblSuffix
+                CBTable2 = "CB2" & vTblSuffix
             End If
             RsTemp = New DataTable
             ' Both SELECT INTO and CREATE TABLE AS fail if the target table already exists, so any
