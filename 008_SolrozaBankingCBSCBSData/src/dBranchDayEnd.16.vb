@@ -54,10 +54,11 @@ Partial Public Class dBranchDayEnd
                 ' Per-call copy of code and notrate, so a past date's rates can be patched without
                 ' touching the currency table. The hhmmss suffix uses the 12-hour clock. On SQL
                 ' Server the # prefix limits the table to this session. On Oracle it is an
-                ' ordinary table, visible to other sessions until the Finally block drops it.
+                ' ordinary table, visible to other sessions until the Finally block drops it, so
+                ' its name carries a suffix unique to this call.
                 sCurDayCurrTblName = "#tmpMGRCurrTbl" & Now.ToString("hhmmss")
             Else
-                sCurDayCurrTblName = "tmpMGRCurrTbl" & Now.ToString("hhmmss")
+                sCurDayCurrTblName = "tmpMGRCurrTbl" & Guid.NewGuid().ToString("N").Substring(0, 8)
             End If
             ' SELECT INTO and CREATE TABLE AS both fail when the name already exists, so any
             ' leftover table of that name is cleared first.
