@@ -134,6 +134,31 @@ Public Class ChargesJobTests
         Assert.Equal(0D, ars.GetRunTimeChgForPatternSubPattern(sb, chg, Pattern, Exempt, plAcNo, 25, 1, Br))
     End Sub
 
+    ' The grade's savings charges copied to current accounts (11) are set for type 11, the savings ones
+    ' kept (the copy taken off after).
+    <Fact>
+    Public Sub AGradesChargesCopiedToAnotherTypeAreSetForThatType()
+        Client.Run(AddressOf CopyScenario)
+    End Sub
+
+    Private Shared Sub CopyScenario()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
+        ChequeBookCharge()
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim grade As Short = CShort(Val(branch.BranchGrade)), chg As Short = EnumCharges.ChargesEnum.chgChequebookIssueCharges
+        Dim copy As New bBrGradeAcTypeCharges
+        Try
+            Assert.True(copy.CopyEntries(grade, grade, "INR", "INR", 10, 11))
+            Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 11, chg))
+            Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 10, chg))
+        Finally
+            copy.CancelCopyEntries(grade, 11)
+        End Try
+    End Sub
+
     ' A slab that charges per unit and by block alike (1 a leaf; 5 a block of 10 leaves, none free): a
     ' book of 25 leaves takes the block charge on its 3 blocks, 15, not on the 25 leaves themselves.
     <Fact>
