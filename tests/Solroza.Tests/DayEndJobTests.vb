@@ -27,6 +27,9 @@ Public Class DayEndJobTests
 
     Private Shared Sub BranchDayEndScenario()
         Prepare()
+        ' The branch's ledger snapshot (report 2) lists its own branch's heads only.
+        Dim snap As DataTable = New bBranchDayEnd().GetSnapReport(2, WorkingDate, WorkingDate, Branch)
+        Assert.Equal({Branch}, snap.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("branchcode"))).Distinct().ToArray())
         Dim pending As Integer = 0
         Try
             Dim passed As Integer = EnterBatch(120D)
