@@ -70,6 +70,7 @@ Partial Public Class dBranchDayEnd
                     ExecuteQuery(UpQuery)
                 End If
             End If
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTodayStmtPrnAcs", gModuleName)
         End Try
