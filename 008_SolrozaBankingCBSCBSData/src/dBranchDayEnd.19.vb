@@ -113,7 +113,7 @@ Partial Public Class dBranchDayEnd
                     ' gives AFAConvTotalBal 100,000.
                     sb.Append(" update MWBReport Set AFAConvTotalBal = (AFATotalBal/a.NotRate),OpBalConv = (OpBal/a.NotRate) from (" & Notquery & ") a ; ")
 
-                    sb.Append(" Alter Table MWBReport Add USDOPbal Money , DrUSD int , CrUSD   Money  , USDTotalBal money;")
+                    sb.Append(" Alter Table MWBReport Add USDOPbal Money , DrUSD Money , CrUSD   Money  , USDTotalBal money;")
                     sb.Append(" Update MWBReport Set USDOpbal  = B.Opbal From MWBReport m ,(select branchcode , sum(openingbalance) as opbal from Accounts Where openingdate <'" & dateString & "' and Actype in(111) and Currencycode ='USD' and " & GetIsNullForSQL() & "(authorised,0)=0 group by branchcode) b where m.branchcode = b.branchcode;")
 
                     sb.Append(" Update MWBReport Set DrUSD = b.DrBal From MWBReport m , (Select branchcode , Sum(Amount) as DrBal from DailyTransactions Where Actype in(111) and crdr > 3 and Status = 0 and authorised = 1 group by branchcode) b where m.branchcode = b.branchcode;")
@@ -133,7 +133,7 @@ Partial Public Class dBranchDayEnd
                     sb.Append(" Alter Table MWBReportSPL Add OPbal   Money,OpBalConv Money;")
                     sb.Append(" Update MWBReportSPL Set Opbal  = B.Opbal From MWBReportSPL m ,(select branchcode , sum(openingbalance) as opbal from Accounts Where openingdate <'" & dateString & "' and Actype in(110) and Currencycode ='AFN' and " & GetIsNullForSQL() & "(authorised,0)=0 group by branchcode) b where m.branchcode = b.branchcode;")
 
-                    sb.Append(" Alter Table MWBReportSPL Add DrAFA int , CrAFA   Money  , AFATotalBal money,AFAConvTotalBal money;")
+                    sb.Append(" Alter Table MWBReportSPL Add DrAFA Money , CrAFA   Money  , AFATotalBal money,AFAConvTotalBal money;")
                     sb.Append(" Update MWBReportSPL Set DrAFA = b.DrBal From MWBReportSPL m , (Select branchcode , Sum(Amount) as DrBal from DailyTransactions Where Actype in(110) and crdr > 3 and Status = 0 and authorised = 1 group by branchcode) b where m.branchcode = b.branchcode;")
                     sb.Append(" Update MWBReportSPL Set CrAFA = b.CrBal From MWBReportSPL m , (Select branchcode , Sum(Amount) as CrBal from DailyTransactions Where Actype in(110) and crdr < 4 and Status = 0 and authorised = 1 group by branchcode) b where m.branchcode = b.branchcode;")
                     sb.Append(" Update MWBReportSPL Set AFATotalBal = " & GetIsNullForSQL() & "(Opbal,0) + " & GetIsNullForSQL() & "(CrAFA,0) - " & GetIsNullForSQL() & "(DrAFa,0) ;")
