@@ -82,6 +82,10 @@ Partial Public Class dBranchDayEnd
             If B.GetReport(ReportId.RPTMNGNDTRAN, RptFileTypeEnum.RPT, True) = True Then
                 B.m_Report.Database.Tables(0).SetDataSource(dTmp)
                 RptTitle = "Manager Day End Report As On " & pTrnDate
+            Else
+                blndata = False
+                GetMgrDayRpt = Nothing
+                GoTo exit_Renamed
             End If
             With B.m_Report.ReportDefinition
                 CType(.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtCurrTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = ""
