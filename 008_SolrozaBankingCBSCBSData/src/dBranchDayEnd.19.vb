@@ -565,6 +565,9 @@ Partial Public Class dBranchDayEnd
 
                 End With
 
+            Else
+                blndata = False
+                Return Nothing
             End If
 
             ' The subreport is reached by its file name, and its first table takes the
