@@ -48,6 +48,7 @@ Partial Public Class dBranchDayEnd : Inherits DataCommon
             rtnlgDDNos = odTrnRemitDetails.GetTotalNonPrintedInstrument(pBranchId, pTrnDate, "DD", dTrnRemitDetails.BankSelectionEnum.OwnBranch)
             rtnlgBCNos = odTrnRemitDetails.GetTotalNonPrintedInstrument(pBranchId, pTrnDate, "BC", dTrnRemitDetails.BankSelectionEnum.OwnBranch)
             odTrnRemitDetails = Nothing
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetTotalNosDDBCInstrNotPrinted", gModuleName, True)
         End Try
