@@ -1086,7 +1086,7 @@ Public Class dBranchMaster
             mMasCode = ExecuteScalar(sSql, True)
 
             ' An unknown branch returns an empty string.
-            If IsNothing(mMasCode) Then
+            If IsNothing(mMasCode) OrElse IsDBNull(mMasCode) Then
                 GetMasCode = ""
                 Exit Function
             Else
