@@ -988,7 +988,7 @@ Public Class dBudgetPraposal
             sSQL.Append("left outer join zones z on r.zone=z.code ")
 
             ' Only authorised monthly entries with a null or 0 status pass.
-            sSQL.Append("WHERE  m.Authorised=1 AND " & GetIsNullForSQL() & "(m.Status,0)=0 and " & GetIsNullForSQL() & "(m.status,0)<>9 ")
+            sSQL.Append("WHERE  m.Authorised=1 AND " & GetIsNullForSQL() & "(m.Status,0)=0 and " & GetIsNullForSQL() & "(a.status,0)<>9 ")
             If BranchCode <> 0 Then
                 sSQL.Append("and m.Branchcode=" & BranchCode & " ")
             End If
