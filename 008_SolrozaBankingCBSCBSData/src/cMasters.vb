@@ -93,7 +93,7 @@ Public Class dCMSCollAgentCityMap
             ' operator has no Users record, and Opr is then null.
             sQuery = "select c.CollectionAgentCode,c.CityCode ,u.AlphaCode as Opr,c.EntryNode ," + Me.GetIsNullForSQL + "(c.Status,0) as status " & _
                     " from CMSCollAgentCityMap c LEFT OUTER JOIN Users u ON c.Operator = u.Code " & _
-                    "    Where " + Me.GetIsNullForSQL + "(c.Authorised, 0) = 0 "
+                    "    Where " + Me.GetIsNullForSQL + "(c.Authorised, 0) = 0 " & whereClause
 
             GetListAuthorised = Me.OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
