@@ -72,6 +72,8 @@ Public Class ReturnsJobTests
         Dim viewRow As DataRow = view.Select("budgetid = " & heads(1)).Single()
         Assert.Equal(200000D, CDec(viewRow("FirstHalf")))
         Assert.Equal(280000D, CDec(viewRow("SecondHalf")))
+        ' The view without a split (the default) shows the head too.
+        Assert.Single(New bBudgetPraposal().GetBudgetViewDate(2027, #4/1/2026#, 1001, groupId).Select("budgetid = " & heads(1)))
 
         ' A deleted head leaves the group's list; the group itself leaves the list of groups.
         Call New bBudgetMaster().DeleteBudget(heads(0))
