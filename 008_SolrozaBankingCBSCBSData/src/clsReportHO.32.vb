@@ -198,10 +198,10 @@ Partial Public Class ClsReportHO
                     strsql.Append(" inner join BranchMaster b ")
                     ' Oracle concatenates with ||, and other databases use +.
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        strsql.Append(" on UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%' " & _
+                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%') " & _
                                       " and b.Code=" & mBranchCode)
                     Else
-                        strsql.Append(" on UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%' " & _
+                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%') " & _
                                       " and b.Code=" & mBranchCode)
                     End If
                 End If
