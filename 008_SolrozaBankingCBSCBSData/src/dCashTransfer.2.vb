@@ -33,8 +33,8 @@ Partial Public Class dCashTransfer
                 ' Each text field is padded with spaces and cut to its width, so longer names or
                 ' addresses are truncated. For the pin, keeping the characters from length-5 keeps
                 ' the last six, so pin 123 becomes 000123.
-                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & "'BRC' ||   " &
-                         Right("00" & CMon, 2) & " ||  " & Right("0000" & CYer, 4) & " ||  " & "'000001' ||   substr(b.Name || rpad(' ',80,' '),1,80) ||  substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " & "'xxxxxxxxxx' ||   substr(b.address1 || rpad(' ',45,' '),1,45) ||  substr(b.address2 || rpad(' ',45,' '),1,45) ||  substr(b.address3 || rpad(' ',45,' '),1,45) ||  substr(b.city || rpad(' ',45,' '),1,45) ||  substr(b.state || rpad(' ',45,' '),1,45) ||  substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))))-5 ) ||  " & "substr(b.Phone1 || rpad(' ',30,' '),1,30) ||  substr(b.Fax || rpad(' ',30,' '),1,30) ||  substr(b.Email || rpad(' ',50,' '),1,50)  as Col1 " & " from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
+                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & "'BRC' ||   '" &
+                         Right("00" & CMon, 2) & "' ||  " & Right("0000" & CYer, 4) & " ||  " & "'000001' ||   substr(b.Name || rpad(' ',80,' '),1,80) ||  substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " & "'xxxxxxxxxx' ||   substr(b.address1 || rpad(' ',45,' '),1,45) ||  substr(b.address2 || rpad(' ',45,' '),1,45) ||  substr(b.address3 || rpad(' ',45,' '),1,45) ||  substr(b.city || rpad(' ',45,' '),1,45) ||  substr(b.state || rpad(' ',45,' '),1,45) ||  substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))))-5 ) ||  " & "substr(b.Phone1 || rpad(' ',30,' '),1,30) ||  substr(b.Fax || rpad(' ',30,' '),1,30) ||  substr(b.Email || rpad(' ',50,' '),1,50)  as Col1 " & " from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
             Else
                 ' Same 453-character layout built with LEFT/RIGHT padding; ISNULL turns missing
                 ' text into blanks of full width.
@@ -136,7 +136,7 @@ Partial Public Class dCashTransfer
                 ' and 19 zeros; appending the value and keeping the last 20 characters left-pads
                 ' it, so 12346 gives 20 characters ending in 12346.
                 strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " &
-                         " 'RAC' ||   " & Right("00" & CMon, 2) & " ||  " & Right("0000" & CYer, 4) &
+                         " 'RAC' ||   '" & Right("00" & CMon, 2) & "' ||  " & Right("0000" & CYer, 4) &
                          " ||  '000001' ||  " &
                          " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " &
