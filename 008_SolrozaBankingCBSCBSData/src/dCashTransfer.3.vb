@@ -56,7 +56,7 @@ Partial Public Class dCashTransfer
                 ' are produced.
                 strsql = "" _
                        & "    Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto,   'INP' || " _
-                       & "    " & Microsoft.VisualBasic.Right("00" & pMon, 2) & " ||  " _
+                       & "    '" & Microsoft.VisualBasic.Right("00" & pMon, 2) & "' ||  " _
                        & "" & Microsoft.VisualBasic.Right("0000" & pYear, 4) & " ||  '000001' || " _
                         & " substr((select nvl(BsrCode,' ') from Branchmaster where code = a.branchcode) || rpad(' ',7,' '),1,7) || " _
                         & " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " _
