@@ -49,7 +49,7 @@ Partial Public Class dCashTransfer
                 ' 1-15: 'INP', month (2), year (4), '000001'.
                 mQry = "    Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & _
                      " 'INP' || " & _
-                     "    " & Microsoft.VisualBasic.Right("00" & vMonth, 2) & " ||  " & Microsoft.VisualBasic.Right("0000" & vYear, 4) & " ||  '000001' || " & _
+                     "    '" & Microsoft.VisualBasic.Right("00" & vMonth, 2) & "' ||  " & Microsoft.VisualBasic.Right("0000" & vYear, 4) & " ||  '000001' || " & _
                      " substr((select nvl(BsrCode,' ') from Branchmaster where code = a.branchcode) || rpad(' ',7,' '),1,7) || " & _
                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " & _
                      " 'A' || " & _
