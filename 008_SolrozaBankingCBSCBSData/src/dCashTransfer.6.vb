@@ -206,8 +206,8 @@ Partial Public Class dCashTransfer
                       " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
                       " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) " & _
                       "as Col1  " & _
-                      "from  ARFTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution  " & _
-                      "where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno and NVL(a.status,0) <> 9" & _
+                      "from  Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution  " & _
+                      "where a.acno in (select acno from ARFTRN) and a.acno = am.acno and NVL(a.status,0) <> 9" & _
                       " and NVL(a.Authorised,0)  = 0 and " & _
                       " a.branchCode = b.code and" & _
                       " a.acno between " & pFAcno & " and " & pTAcno & _
