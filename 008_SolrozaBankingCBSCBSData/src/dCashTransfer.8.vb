@@ -36,23 +36,23 @@ Partial Public Class dCashTransfer
             DeleteDummyTable(TempTable)
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Oracle treats a null in || as an empty string, so a null text column still fills
-                ' its full padded width. The account number and customer code are right-aligned in
-                ' 20 zero-filled characters, so 12345 becomes 00000000000000012345. The '000001'
+                ' its full padded width. The account number is right-aligned in 20 zero-filled
+                ' characters, so 12345 becomes 00000000000000012345, the customer code in 10. The '000001'
                 ' at positions 10-15 is a placeholder overwritten by the row number when the lines
                 ' are read back. The constitution CASE takes the first pattern that matches, and
                 ' no match gives 'Z'.
-                sSql = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " _
-                    & "'LPE' ||  " & Right("00" & Month, 2) & " ||  " & Right("0000" & Year, 4) & " ||  " _
+                sSql = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, Col1 from (select distinct " _
+                    & "'LPE' ||  '" & Right("00" & Month, 2) & "' ||  " & Right("0000" & Year, 4) & " ||  " _
                     & "'000001' ||  " _
                     & "substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " _
                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) ||  " _
                     & "'A' ||  " _
                     & "substr(c.Name || rpad(' ',80,' '),1,80) ||  " _
-                    & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-19 ) ||  " _
+                    & "substr(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-9 ) ||  " _
                     & "substr(' ' || rpad(' ',50,' '),1,50) ||  " _
-                    & "to_char(c.RegistrationDate,'DD') ||   " _
-                    & "  to_char(c.RegistrationDate,'MM') ||   " _
-                    & "  to_char(c.RegistrationDate,'YYYY') ||  " _
+                    & "NVL(to_char(c.RegistrationDate,'DD'),'00') ||   " _
+                    & "  NVL(to_char(c.RegistrationDate,'MM'),'00') ||   " _
+                    & "  NVL(to_char(c.RegistrationDate,'YYYY'),'0000') ||  " _
                     & "  NVL(case when  co.descr Like '%Sole Proprietorship%' then 'A' " _
                     & " when  co.descr like '%Firm%' then 'B' " _
                     & " when  co.descr like '%HUF%' then 'C' " _
@@ -75,7 +75,7 @@ Partial Public Class dCashTransfer
                     & "substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))))-5 ) ||  " _
                     & "substr(C.ResPhone1 || rpad(' ',30,' '),1,30) ||  " _
                     & "substr(C.ResFax || rpad(' ',30,' '),1,30) ||  " _
-                    & "substr(C.EmailID || rpad(' ',30,' '),1,30) ||  " _
+                    & "substr(C.EmailID || rpad(' ',50,' '),1,50) ||  " _
                     & "substr(c.OfficeAddress1 || rpad(' ',45,' '),1,45) ||  " _
                     & "substr(c.OfficeAddress2 || rpad(' ',45,' '),1,45) ||  " _
                     & "substr(c.OfficeAddress3 || rpad(' ',45,' '),1,45) ||  " _
@@ -87,7 +87,8 @@ Partial Public Class dCashTransfer
                     & "from ARFTRN t, Accounts a,Branchmaster B,Customer c Left Outer Join Constitution co " _
                     & "on co.code = c.Constitution  where t.acno = a.acno and  " _
                     & "c.code = a.customerNumber And a.acno between " & pFAcno & " and " & pTAcno _
-                    & " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  "
+                    & " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  " _
+                    & " and a.branchcode = b.code ) "
 
             Else
 
@@ -341,7 +342,7 @@ Partial Public Class dCashTransfer
                     & "'CBA' ||  " _
                     & "'00000001' ||  " _
                     & "'CTL' ||  " _
-                     & "" & Right("00" & Month, 2) & " ||  " _
+                     & "'" & Right("00" & Month, 2) & "' ||  " _
                     & "" & Right("0000" & Year, 4) & " ||  " _
                     & "substr(Bm.BankName || rpad(' ',80,' '),1,80) ||  " _
                     & "'A' ||    " _
