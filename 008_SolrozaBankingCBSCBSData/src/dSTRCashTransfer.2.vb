@@ -29,7 +29,7 @@ Partial Public Class dSTRCashTransfer
                 ' cut to its exact width, so every record has the same length.
                 sSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & _
                 "'BRC' || " & _
-                "  " & Right("00" & sMonth, 2) & _
+                "  '" & Right("00" & sMonth, 2) & "'" & _
                 " ||  " & Right("0000" & sYear, 4) & _
                 " ||  '000001' ||  " & _
                 " substr(b.Name || rpad(' ',80,' '),1,80) || " & _
@@ -187,7 +187,7 @@ Partial Public Class dSTRCashTransfer
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 sSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & _
               " 'RAC' || " & _
-              "  " & Right("00" & sMonth, 2) & _
+              "  '" & Right("00" & sMonth, 2) & "'" & _
               " ||  " & Right("0000" & sYear, 4) & _
               " ||  '000001' ||  " & _
               " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " & _
@@ -196,18 +196,18 @@ Partial Public Class dSTRCashTransfer
               " NVL(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then 'C' end  ,'Z') || " & _
               " NVL(case when  co.descr Like '%Individual%' then 'A'  " & _
               " when  co.descr like '%Legal Person/Entity Excluding%' then 'B'  " & _
-              " when  co.descr like '%Central/ State Government%' then 'C'  " & _
-              " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') || " & _
+              " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D'  " & _
+              " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') || " & _
               " to_char(a.OpeningDate,'DD') ||  " & _
               "   to_char(a.OpeningDate,'MM') ||  " & _
               "   to_char(a.OpeningDate,'YYYY') || " & _
               "  'A' ||  " & _
-              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrCashTurnOver,'.','') as varchar2(20)))))-19 ) || " & _
-              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrCashTurnOver,'.','') as varchar2(20)))))-19 ) as Col1  " & _
-              " from  CBSTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " & _
-              " where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno and NVL(a.status,0) <> 9 and" & _
+              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " & _
+              " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) as Col1  " & _
+              " from  Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " & _
+              " where a.acno in (select acno from CBSTRN) and a.acno = am.acno and NVL(a.status,0) <> 9 and" & _
               " NVL(a.Authorised,0)  = 0 and  a.branchCode = b.code " & _
                 " and a.acno between " & pFAcno & " and " & pTAcno & " and c.Code = a.CustomerNumber "
             Else
@@ -292,13 +292,13 @@ Partial Public Class dSTRCashTransfer
 "Right('00' + rtrim(ltrim(convert(char(2),'" & sMonth & "'))),2) +  Right('0000' + rtrim(ltrim(convert(char(4),'" & sYear & "'))),4) + " & _
 "left(isnull(STR('000001', 6),'') + space(6),6) +  " & _
  "left(isnull(b.BSRCode,'') + space(7),7) + " & _
- "Right('0000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) + " & _
+ "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) + " & _
  "left(isnull(a.Name,'') + space(80),80) + " & _
  "isnull(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then 'C' end  ,'Z') +  " & _
   "  isnull(case when  co.descr Like '%Individual%' then 'A'  " & _
   "when  co.descr like '%Legal Person/Entity Excluding%' then 'B'  " & _
-  "when  co.descr like '%Central/ State Government%' then 'C'  " & _
-  "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') + " & _
+  "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D'  " & _
+  "when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') + " & _
   " Right('00' + rtrim(ltrim(  isnull(convert(char(2),day(a.OpeningDate)),'')   ) ),2) + " & _
   "Right('00' + rtrim(ltrim(  isnull(convert(char(2),month(a.OpeningDate)),'')  )),2) + " & _
   "Right('0000' + rtrim(ltrim(  isnull(convert(char(4),year(a.OpeningDate)),'')  )),4) + " & _
