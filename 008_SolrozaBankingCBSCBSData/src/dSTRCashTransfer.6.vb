@@ -48,7 +48,7 @@ Partial Public Class dSTRCashTransfer
                 ' fixed.
                 mSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " _
                      & "'BRC' ||   " _
-                     & Microsoft.VisualBasic.Right("00" & mFMonth, 2) & " ||  " _
+                     & "'" & Microsoft.VisualBasic.Right("00" & mFMonth, 2) & "' ||  " _
                      & Microsoft.VisualBasic.Right("0000" & mFYear, 4) & " ||  " _
                      & "'000001' ||   substr(b.Name || rpad(' ',80,' '),1,80) ||  " _
                      & "substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " _
@@ -192,12 +192,12 @@ Partial Public Class dSTRCashTransfer
             DeleteDummyTable(TempTable)
 
             Dim mSQL As String
-            ' ARFTRN must already exist; the inner join means only accounts with a row in it
+            ' ARFTRN must already exist; only accounts with a row in it, each once,
             ' are reported, and turnover comes from AccountMaster.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 mSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto,  " _
                      & "'RAC' ||   " _
-                     & Microsoft.VisualBasic.Right("00" & mFMonth, 2) & " ||  " _
+                     & "'" & Microsoft.VisualBasic.Right("00" & mFMonth, 2) & "' ||  " _
                      & Microsoft.VisualBasic.Right("0000" & mFYear, 4) & " ||  " _
                      & "'000001' ||   substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " _
                      & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) ||  " _
@@ -209,18 +209,18 @@ Partial Public Class dSTRCashTransfer
                      & "NVL(case " _
                      & "when  co.descr Like '%Individual%' then 'A'   " _
                      & "when  co.descr like '%Legal Person/Entity Excluding%' then 'B'  " _
-                     & "when  co.descr like '%Central/ State Government%' then 'C'  " _
-                     & "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') ||  " _
+                     & "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D'  " _
+                     & "when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') ||  " _
                      & "to_char(a.OpeningDate,'DD') ||     " _
                      & "to_char(a.OpeningDate,'MM') ||     " _
                      & "to_char(a.OpeningDate,'YYYY') ||    'A' ||   " _
-                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrTurnOver,'.','') as varchar2(20)))))-19 ) ||  " _
-                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrTurnOver,'.','') as varchar2(20)))))-19 ) ||  " _
-                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrCashTurnOver,'.','') as varchar2(20)))))-19 ) ||  " _
-                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrCashTurnOver,'.','') as varchar2(20)))))-19 ) " _
+                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))))-19 ) ||  " _
+                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) ||  " _
+                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) ||  " _
+                     & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) " _
                      & "as Col1 " _
-                     & " from  ARFTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " _
-                     & " where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno " _
+                     & " from  Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " _
+                     & " where a.acno in (select acno from ARFTRN) and a.acno = am.acno " _
                      & "and NVL(a.status,0) <> 9 and NVL(a.Authorised,0)  = 0 " _
                      & "and  a.branchCode = b.code " _
                      & "and a.acno between " & pFAcno & " and " & pTAcno & " and c.Code = a.CustomerNumber "
@@ -343,8 +343,8 @@ Partial Public Class dSTRCashTransfer
                   & "isnull(case " _
                   & "when  co.descr Like '%Individual%' then 'A'   " _
                   & "when  co.descr like '%Legal Person/Entity Excluding%' then 'B'  " _
-                  & "when  co.descr like '%Central/ State Government%' then 'C'  " _
-                  & "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') +   " _
+                  & "when  co.descr like '%Central/ State Government Owned undertaking%' then 'D'  " _
+                  & "when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') +   " _
                   & "left(isnull(case  a.status " _
                   & "when  1 then 'A' " _
                   & "when 2 then 'I' " _
