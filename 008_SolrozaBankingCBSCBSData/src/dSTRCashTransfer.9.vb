@@ -51,7 +51,7 @@ Partial Public Class dSTRCashTransfer
                     " as select cast(Rownum as Number(10)) AS Auto, " &
                     " " &
                     " 'RAC' ||   " &
-                    Right("00" & mMonth, 2) & " ||  " &
+                    "'" & Right("00" & mMonth, 2) & "' ||  " &
                     Right("0000" & mYear, 4) & " ||  " &
                     " '000001' || " &
                     "  substr(b.BSRCode || rpad(' ',7,' '),1,7) || " &
@@ -69,24 +69,23 @@ Partial Public Class dSTRCashTransfer
                     " ||  NVL(case " &
                     " when  co.descr Like '%Individual%' then 'A' " &
                     "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " &
-                    " when  co.descr like '%Central/ State Government%' then 'C' " &
-                    " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D'" &
+                    " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " &
+                    " when  co.descr like '%Central/ State Government%' then 'C'" &
                     " end ,'Z') || " &
                         " to_char(a.OpeningDate,'DD') || " &
                         "  to_char(a.OpeningDate,'MM') || " &
                         "  to_char(a.OpeningDate,'YYYY') || " &
                         " 'A' || " &
-                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrTurnOver,'.','') as varchar2(20)))))-19 ) || " &
-                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrTurnOver,'.','') as varchar2(20)))))-19 ) || " &
-                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.CrCashTurnOver,'.','') as varchar2(20)))))-19 ) || " &
-                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(am.DrCashTurnOver,'.','') as varchar2(20)))))-19 )  as Col1 " &
-                    " from  ARFTRN t," & _
+                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrTurnOver,0) as number(10)),'.','') as varchar2(20)))))-19 ) || " &
+                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) || " &
+                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " &
+                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 )  as Col1 " &
+                    " from " & _
                                   " Accounts a ," & _
                                   "BranchMaster B ," & _
                                       " AccountMaster am ," & _
                                       "Customer c Left Outer Join Constitution co on co.code = c.Constitution " & _
-                                  " where t.acno = a.acno " & _
-                                  "and t.acno = am.acno  " & _
+                                  " where a.acno in (select acno from ARFTRN) " & _
                                   "and a.acno = am.acno  " & _
                                   "and NVL(a.status,0) <> 9 " & _
                                   "and NVL(a.Authorised,0)  = 0 " & _
