@@ -42,7 +42,7 @@ Partial Public Class dSTRCashTransfer
             If DBType = DataBaseTypeEnum.Oracle Then
                 sqlstr = "    Create Table " + TempTable + " as select cast(Rownum as Number(10)) AS Auto, " + _
                 "  'INP' || " + _
-                "  " & Right("00" + MonStr, 2) & " || " + _
+                "  '" & Right("00" + MonStr, 2) & "' || " + _
                 "  " & Right("0000" & YearStr, 4) & " || " + _
                 "  '000001' || " + _
                 "  substr((select nvl(BsrCode,' ') from Branchmaster where code = a.branchcode) || rpad(' ',7,' '),1,7) || " + _
@@ -447,7 +447,7 @@ Partial Public Class dSTRCashTransfer
                   " substr(col1,264,8) as csvBdate, " & _
                   " substr(col1,272,1) as csvGender, " & _
                   " substr(col1,273,2) as csvNationality, " & _
-                  " substr(col1,274,1) as csvIdType, " & _
+                  " substr(col1,275,1) as csvIdType, " & _
                   " substr(col1,276,10) as csvIdNumber , " & _
                   " substr(col1,286,20) as csvAuthority , " & _
                   " substr(col1,306,20) as csvPlace , " & _
