@@ -48,7 +48,7 @@ Partial Public Class dSTRCashTransfer
                 Str = "    " & _
                   "Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto,  " & _
                   " 'INP' ||    " & _
-                    "" & Microsoft.VisualBasic.Right("00" & tMonth, 2) & " ||  " & _
+                    "'" & Microsoft.VisualBasic.Right("00" & tMonth, 2) & "' ||  " & _
                       "" & Microsoft.VisualBasic.Right("0000" & tYear, 4) & _
                       " ||  '000001' ||" & _
                     "  substr((select nvl(BsrCode,' ') from Branchmaster where code = a.branchcode) || rpad(' ',7,' '),1,7) ||" & _
@@ -363,7 +363,7 @@ Partial Public Class dSTRCashTransfer
                                       " substr(col1,264,8) as csvBdate, " & _
                                       " substr(col1,272,1) as csvGender, " & _
                                       " substr(col1,273,2) as csvNationality, " & _
-                                      " substr(col1,274,1) as csvIdType, " & _
+                                      " substr(col1,275,1) as csvIdType, " & _
                                       " substr(col1,276,10) as csvIdNumber , " & _
                                       " substr(col1,286,20) as csvAuthority , " & _
                                       " substr(col1,306,20) as csvPlace , " & _
