@@ -62,19 +62,19 @@ Partial Public Class dSTRCashTransfer
                 ' space-and-zeros prefix; for example, Acno 12345 becomes fifteen zeros followed
                 ' by 12345.
                 strSql = " Create Table " & TempTable & " as " & _
-                    "select cast(Rownum as Number(10)) AS Auto, " & _
+                    "select cast(Rownum as Number(10)) AS Auto, Col1 from (select distinct " & _
                     "'LPE' ||  " & _
-                    Right("00" & pMon, 2) & " ||  " & Right("0000" & pYr, 4) & " ||  " & _
+                    "'" & Right("00" & pMon, 2) & "' ||  " & Right("0000" & pYr, 4) & " ||  " & _
                     "'000001' ||  " & _
                     "substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " & _
                     "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) ||  " & _
                     "'A' ||  " & _
                     "substr(c.Name || rpad(' ',80,' '),1,80) ||  " & _
-                    "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-19 ) ||  " & _
+                    "substr(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-9 ) ||  " & _
                     "substr(' ' || rpad(' ',50,' '),1,50) ||  " & _
-                    "to_char(c.RegistrationDate,'DD') ||    " & _
-                    " to_char(c.RegistrationDate,'MM') ||    " & _
-                    " to_char(c.RegistrationDate,'YYYY') ||   " & _
+                    "NVL(to_char(c.RegistrationDate,'DD'),'00') ||    " & _
+                    " NVL(to_char(c.RegistrationDate,'MM'),'00') ||    " & _
+                    " NVL(to_char(c.RegistrationDate,'YYYY'),'0000') ||   " & _
                     " NVL(case when  co.descr Like '%Sole Proprietorship%' then 'A' " & _
                     " when  co.descr like '%Firm%' then 'B' " & _
                     " when  co.descr like '%HUF%' then 'C' " & _
@@ -97,7 +97,7 @@ Partial Public Class dSTRCashTransfer
                     "substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))))-5 ) ||  " & _
                     "substr(C.ResPhone1 || rpad(' ',30,' '),1,30) ||  " & _
                     "substr(C.ResFax || rpad(' ',30,' '),1,30) ||  " & _
-                    "substr(C.EmailID || rpad(' ',30,' '),1,30) ||  " & _
+                    "substr(C.EmailID || rpad(' ',50,' '),1,50) ||  " & _
                     "substr(c.OfficeAddress1 || rpad(' ',45,' '),1,45) ||  " & _
                     "substr(c.OfficeAddress2 || rpad(' ',45,' '),1,45) ||  " & _
                     "substr(c.OfficeAddress3 || rpad(' ',45,' '),1,45) ||  " & _
@@ -108,7 +108,8 @@ Partial Public Class dSTRCashTransfer
                     "substr(c.OffFax || rpad(' ',30,' '),1,30) as Col1 " & _
                     " from CBSTRN t, Accounts a,Branchmaster B,Customer c Left Outer Join Constitution co on co.code = c.Constitution " & _
                     " where t.acno = a.acno and  c.code = a.customerNumber And a.acno between " & pFAcno & " and " & pTAcno & _
-                    " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  "
+                    " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  " & _
+                    " and a.branchcode = b.code ) "
             Else
                 ' An account qualifies if it has any CBSTRN row, or if it has status 10 and a
                 ' freeze with status 0 dated between pDate and pEndDate. In both cases it must
@@ -367,7 +368,7 @@ Partial Public Class dSTRCashTransfer
                     "'CBA' ||  " & _
                     "'00000001' ||  " & _
                     "'CTL' ||  " & _
-                    Right("00" & pMon, 2) & " ||  " & Right("0000" & pYr, 4) & " ||  " & _
+                    "'" & Right("00" & pMon, 2) & "' ||  " & Right("0000" & pYr, 4) & " ||  " & _
                     "substr(Bm.BankName || rpad(' ',80,' '),1,80) ||  " & _
                     "'A' ||   " & _
                     " substr(b.RBICode || rpad(' ',7,' '),1,7) ||  " & _
