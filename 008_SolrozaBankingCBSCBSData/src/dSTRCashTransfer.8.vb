@@ -49,17 +49,17 @@ Partial Public Class dSTRCashTransfer
                 ' description containing both "Firm" and "Trust" gives B, and no match or no
                 ' Constitution row gives Z.
                 mStrSql = " Create Table " & TempTable & " as" _
-                        & " select cast(Rownum as Number(10)) AS Auto, 'LPE' ||  " _
-                        & Right("00" & mStrmm, 2) & " ||  " & Right("0000" & mStrYY, 4) _
+                        & " select cast(Rownum as Number(10)) AS Auto, Col1 from (select distinct 'LPE' ||  '" _
+                        & Right("00" & mStrmm, 2) & "' ||  " & Right("0000" & mStrYY, 4) _
                         & " ||  '000001' ||  " _
                         & "substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " _
                         & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) ||  'A' ||  " _
                         & "substr(c.Name || rpad(' ',80,' '),1,80) ||  " _
-                        & "substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-19 ) ||  " _
+                        & "substr(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))), length(rpad(' ', 10, '0') || rtrim(ltrim(cast(C.code as varchar2(20)))))-9 ) ||  " _
                         & "substr(' ' || rpad(' ',50,' '),1,50) ||  " _
-                        & "to_char(c.RegistrationDate,'DD') ||  " _
-                        & "   to_char(c.RegistrationDate,'MM') ||  " _
-                        & "   to_char(c.RegistrationDate,'YYYY') ||  " _
+                        & "NVL(to_char(c.RegistrationDate,'DD'),'00') ||  " _
+                        & "   NVL(to_char(c.RegistrationDate,'MM'),'00') ||  " _
+                        & "   NVL(to_char(c.RegistrationDate,'YYYY'),'0000') ||  " _
                         & "  NVL(case when  co.descr Like '%Sole Proprietorship%' then 'A' " _
                         & " when  co.descr like '%Firm%' then 'B' " _
                         & " when  co.descr like '%HUF%' then 'C' " _
@@ -82,7 +82,7 @@ Partial Public Class dSTRCashTransfer
                         & "substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(C.ResPin as varchar2(6)))))-5 ) ||  " _
                         & "substr(C.ResPhone1 || rpad(' ',30,' '),1,30) ||  " _
                         & "substr(C.ResFax || rpad(' ',30,' '),1,30) ||  " _
-                        & "substr(C.EmailID || rpad(' ',30,' '),1,30) ||  " _
+                        & "substr(C.EmailID || rpad(' ',50,' '),1,50) ||  " _
                         & "substr(c.OfficeAddress1 || rpad(' ',45,' '),1,45) ||  " _
                         & "substr(c.OfficeAddress2 || rpad(' ',45,' '),1,45) ||  " _
                         & "substr(c.OfficeAddress3 || rpad(' ',45,' '),1,45) ||  " _
@@ -96,7 +96,8 @@ Partial Public Class dSTRCashTransfer
                         & " where t.acno = a.acno and " _
                         & " c.code = a.customerNumber " _
                         & "And a.acno between " & pFAcno & " and " & pTAcno & _
-                        " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  "
+                        " and NVL(a.status,0) <> 9 and NVL(a.Authorised,0) = 0  " _
+                        & " and a.branchcode = b.code ) "
 
             Else
                 mStrSql = "select distinct IDENTITY(int, 1,1) AS Auto, " _
@@ -348,7 +349,7 @@ Partial Public Class dSTRCashTransfer
                             & "'CBA' ||  " _
                             & "'00000001' ||  " _
                             & "'CTL' ||  " _
-                            & Right("00" & mStrmm, 2) & " ||  " & Right("0000" & mStrYY, 4) _
+                            & "'" & Right("00" & mStrmm, 2) & "' ||  " & Right("0000" & mStrYY, 4) _
                             & " ||  substr(Bm.BankName || rpad(' ',80,' '),1,80) ||  " _
                             & "'A' ||   " _
                             & " substr(b.RBICode || rpad(' ',7,' '),1,7) ||  " _
