@@ -84,7 +84,11 @@ Public Partial Class dSTRCashTransfer
                 ' into CBSTRN then renumbers Auto in account and date order.
                 ExecuteQuery("Insert into CBSTRNTMP (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRN", True, 180)
                 ExecuteQuery("Truncate table CBSTRN", True, 180)
-                ExecuteQuery("Insert into CBSTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                If DBType = DataBaseTypeEnum.Oracle Then
+                    ExecuteQuery("Insert into CBSTRN (Auto,AcNo,Col1,TrnDate) select Rownum,AcNo,Col1,TrnDate from (select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto)", True, 180)
+                Else
+                    ExecuteQuery("Insert into CBSTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from CBSTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                End If
                 DeleteDummyTable("CBSTRNTMP")
 
             End If
@@ -123,7 +127,7 @@ Public Partial Class dSTRCashTransfer
                     If ftab = ttab And strFdate = strTdate Then
                         tabName = GetTrnMonthTableName(CDate(pFDate), True)
                     Else
-                        If ftab <> ttab OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
+                        If ftab <> ttab OrElse strFdate <> strTdate OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
 
                             ' Leftovers from an earlier run are dropped first. A failure here,
                             ' such as the objects not existing, is ignored.
@@ -170,11 +174,11 @@ Public Partial Class dSTRCashTransfer
                             ExecuteQuery("Create View CashTrnView as " & ViewSQL, True, 180)
                             Select Case DBType
                                 Case DataBaseTypeEnum.Oracle
-                                    ' Only crdr below 4 is copied. Every later query over
-                                    ' tmptable therefore sees codes 1-3 only.
-                                    ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                    ' Every crdr code is copied; the queries below pick the
+                                    ' codes of the pass.
+                                    ExecuteQuery("Create table tmptable as select * from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                                 Case DataBaseTypeEnum.SQLSERVER
-                                    ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                    ExecuteQuery("Select * into tmptable  from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                                     ' These indexes cover the trndate, acno and type/status
                                     ' filters applied next.
                                     ExecuteQuery(" create index ix_tmptable_trndate on tmptable (trndate);create index ix_tmptable_Acno on tmptable (Acno);create index ix_tmptable_type on tmptable (Type,status); ", True, 180)
@@ -200,7 +204,7 @@ Public Partial Class dSTRCashTransfer
                     & "   to_char(x.trndate,'YYYY') ||" _
                     & "    'C' ||" _
                     & "      NVL(case  when  x.crdr < 4 then 'C' end ,'D') ||" _
-                    & "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) ||" _
+                    & "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) ||" _
                     & "  substr(x.CurrencyCode || rpad(' ',3,' '),1,3) ||" _
                     & "  'X' ||" _
                     & "        substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate  from " & tabName & " x where Acno in (select  " _
@@ -294,7 +298,7 @@ Public Partial Class dSTRCashTransfer
                     & "   to_char(x.trndate,'YYYY') ||" _
                     & "    'C' ||" _
                     & "      NVL(case  when  x.crdr < 4 then 'C' end ,'D') ||" _
-                    & "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) ||" _
+                    & "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) ||" _
                     & "  substr(x.CurrencyCode || rpad(' ',3,' '),1,3) ||" _
                     & "  'X' ||" _
                     & "        substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate  from " & tabName & " x where Acno in (select acno from " & tabName _
@@ -349,7 +353,7 @@ Public Partial Class dSTRCashTransfer
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' The column split follows the Col1 layout. Commas in particulars become
                 ' spaces so one field cannot split into two CSV cells.
-                dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn,substr('000000' + to_char(Auto),1,6) as csvCol2Auto, " & _
+                dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn,substr('000000' || to_char(Auto),-6) as csvCol2Auto, " & _
                  " substr(col1,10,7) as csvCol3BsrCode, " & _
                  " substr(col1,17,20) as csvCol4AcNo, " & _
                  " substr(col1,37,20) as csvCol5Auto, " & _
