@@ -70,7 +70,11 @@ Partial Public Class dSTRCashTransfer
                 ' in that order.
                 ExecuteQuery("Insert into ARFTRNTMP (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRN", True, 180)
                 ExecuteQuery("Truncate table ARFTRN", True, 180)
-                ExecuteQuery("Insert into ARFTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                    ExecuteQuery("Insert into ARFTRN (Auto,AcNo,Col1,TrnDate) select rownum,AcNo,Col1,TrnDate from (select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto)", True, 180)
+                Else
+                    ExecuteQuery("Insert into ARFTRN (AcNo,Col1,TrnDate) select AcNo,Col1,TrnDate from ARFTRNTMP Order by AcNo,TrnDate,Auto", True, 180)
+                End If
 
                 DeleteDummyTable("ARFTRNTMP")
                 GoTo EndMe
@@ -109,7 +113,7 @@ Partial Public Class dSTRCashTransfer
                 If strFYear = strTYear And strFMonthYear = strTMonthYear Then
                     'Creates table in database if it dosn't exist..
                     tblName = GetTrnMonthTableName(pFDate, True)
-                ElseIf strFYear <> strTYear OrElse pFDate <> WorkingDate And pTDate <> WorkingDate Then
+                ElseIf strFYear <> strTYear OrElse strFMonthYear <> strTMonthYear OrElse pFDate <> WorkingDate And pTDate <> WorkingDate Then
                     'Drops Tables and Views existing in database if present...
                     Try
                         ' Leftovers from an earlier run are removed first. The names are fixed, so
@@ -144,10 +148,10 @@ Partial Public Class dSTRCashTransfer
                     'And Creating Index if not created...
                     Select Case DBType
                         Case EnumClass.DataBaseTypeEnum.Oracle
-                            ' Only rows with crdr below 4 reach tmptable.
-                            ExecuteQuery("Create table tmptable as select * from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                            ' Rows of every crdr code reach tmptable.
+                            ExecuteQuery("Create table tmptable as select * from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                         Case EnumClass.DataBaseTypeEnum.SQLServer
-                            ExecuteQuery("Select * into tmptable  from CashTrnView where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                            ExecuteQuery("Select * into tmptable  from CashTrnView where acno between " & pFAcno & " and " & pTAcno, True, 180)
                             ' These indexes match the trndate, acno and type/status filters of the
                             ' report query. The Oracle branch creates none.
                             ExecuteQuery(" create index ix_tmptable_trndate on tmptable (trndate);create index ix_tmptable_Acno on tmptable (Acno);create index ix_tmptable_type on tmptable (Type,status); ", True, 180)
@@ -158,7 +162,7 @@ Partial Public Class dSTRCashTransfer
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Col1 layout, 1-based: 1-3 'TRN', 4-9 '000001', 10-16 BsrCode, 17-36 Acno, 37-56
-                ' Auto, 57-64 DDMMYYYY, 65 'C', 66 C or D, 67-86 amount without its decimal point,
+                ' Auto, 57-64 DDMMYYYY, 65 'C', 66 C or D, 67-86 amount rounded to whole units,
                 ' 87-89 currency, 90 'X', then 91-100 particulars. The Oracle CSV offsets below
                 ' depend on this layout. Numbers are padded by taking the last 20 characters of a
                 ' space, 19 zeros and the value, so Acno 123 gives seventeen zeros then 123.
@@ -173,7 +177,7 @@ Partial Public Class dSTRCashTransfer
                         "   to_char(x.trndate,'YYYY') ||" & _
                         "    'C' ||" & _
                         "      NVL(case  when  x.crdr < 4 then 'C' end ,'D') ||" & _
-                        "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) ||" & _
+                        "  substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) ||" & _
                         "  substr(x.CurrencyCode || rpad(' ',3,' '),1,3) ||" & _
                         "  'X' ||" & _
                         "        substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate  from " & _
@@ -193,8 +197,8 @@ Partial Public Class dSTRCashTransfer
                 ' right-aligned, 50-59 yyyy-mm-dd, 60-79 Auto, 80 mode, 81 C or D, 82-101 amount,
                 ' 102-104 currency, fixed fillers up to 229, then 230-279 particulars. The SQL
                 ' Server CSV offsets below depend on this layout. The amount is rounded to a whole
-                ' number and zero-padded to 20, so 1500.50 becomes 1501. In the mode CASE the
-                ' first match wins, so crdr 5 gives 'A' and only 3 gives 'B'. An account can also
+                ' number and zero-padded to 20, so 1500.50 becomes 1501. In the mode CASE crdr 2
+                ' and 5 give 'A', 3 and 6 give 'B'. An account can also
                 ' qualify through a strCrdr3 row that shares a tdbatchnumber with an authorised
                 ' fund transfer on a branchhoaccounts account with the same date and amount, where
                 ' branchcode differs from transactioncode. Only accounts with an AccountFreez
@@ -208,7 +212,7 @@ Partial Public Class dSTRCashTransfer
                         "   Right('00' + rtrim(ltrim(  isnull(convert(char(2),month(x.trnDate)),'')   )),2) + '-' +" & _
                         "   Right('00' + rtrim(ltrim(  isnull(convert(char(2),day(x.trnDate)),'')   )),2) +" & _
                         "     Right(space(20) + rtrim(ltrim(convert(char(20),x.Auto))),20) +" & _
-                        "     left(case when x.crdr in(1 , 4) then 'C' when x.crdr in(2 , 5) then 'A' when x.crdr in(3 , 5) then  'B' else 'Z' End  + space(1),1) +" & _
+                        "     left(case when x.crdr in(1 , 4) then 'C' when x.crdr in(2 , 5) then 'A' when x.crdr in(3 , 6) then  'B' else 'Z' End  + space(1),1) +" & _
                         "       isnull(case  when  x.crdr < 4 then 'C' end ,'D')  +" & _
                         "       Right('00000000000000000000' + rtrim(ltrim(convert(char(20),replace((convert(int,round(x.Amount,0))),'.','')))),20) +" & _
                         "     left(isnull(x.CurrencyCode,'') + space(3),3) +" & _
@@ -278,7 +282,7 @@ Partial Public Class dSTRCashTransfer
                     " to_char(x.trndate,'YYYY') ||   " & _
                     " 'C' ||     " & _
                     " NVL(case  when  x.crdr < 4 then 'C' end ,'D') || " & _
-                    " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(x.Amount,'.','') as varchar2(20)))))-19 ) || " & _
+                    " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(round(x.Amount,0),'.','') as varchar2(20)))))-19 ) || " & _
                     " substr(x.CurrencyCode || rpad(' ',3,' '),1,3) || " & _
                     " 'X' ||       " & _
                     " substr(x.Particulars || rpad(' ',10,' '),1,10) as Col1 , x.trndate  from " & _
@@ -337,7 +341,7 @@ EndMe:
             End If
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 dtCSV = OpenDataTable(" select substr(col1,1,3) as csvCol1Trn," & _
-                                                 "substr('000000' + to_char(Auto),1,6) as csvCol2Auto, " & _
+                                                 "lpad(to_char(Auto),6,'0') as csvCol2Auto, " & _
                                                  " substr(col1,10,7) as csvCol3BsrCode, " & _
                                                  " substr(col1,17,20) as csvCol4AcNo, " & _
                                                  " substr(col1,37,20) as csvCol5Auto, " & _
