@@ -254,6 +254,24 @@ Public Class CashJobTests
             .CrDr = If(optionId = 14, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit)}
     End Function
 
+    ' A branch's teller that has no drawer yet is listed, with cashier code 0.
+    <Fact>
+    Public Sub TheCashierListNamesATellerWithoutADrawer()
+        Client.Run(AddressOf CashierListScenario)
+    End Sub
+
+    Private Shared Sub CashierListScenario()
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("j08new") Then
+            user = New bUsers With {.AlphaCode = "j08new", .Name = "J08 NEW TELLER", .BranchCode = 1001, .LogInBranch = 1001,
+                .PassingLevel = 9, .CashierType = 3, .ChangeFrequency = 30, .CreatedBy = 1}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), user.ErrorStr)
+            Assert.True(user.GetRecordbyAlphacode("j08new"))
+        End If
+        Dim listed = New bCashier().GetListByCurruency(1001, "INR").Rows.Cast(Of DataRow)
+        Assert.Contains(listed, Function(r) CInt(r("code")) = user.code AndAlso CInt(r("CashierCode")) = 0)
+    End Sub
+
     ' A teller (cashier type 3: receipts and payments) at its terminal, the teller's INR account passed
     ' and the drawer opened with 10 notes of 100; all entered once and re-used.
     Friend Shared Function OpenTeller(ByVal alpha As String, ByRef terminal As Short) As Integer
