@@ -269,6 +269,21 @@ Public Class ClearingJobTests
         Return Checker()
     End Function
 
+    <Fact>
+    Public Sub ChequeReturnedByTheClearingHouseIsSavedAndReadBack()
+        Client.Run(AddressOf RbiReturnScenario)
+    End Sub
+
+    ' A cheque the clearing house sends back is recorded (bChqReturnFromRBI) and read back.
+    Private Shared Sub RbiReturnScenario()
+        Dim ret As New bChqReturnFromRBI With {.ReturnDate = WorkingDate, .BranchCode = 1001, .BCBCode = "101001",
+            .ChqNo = 700101, .ChqDate = WorkingDate, .Amount = 500D, .Returned = 1}
+        Assert.True(ret.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bChqReturnFromRBI
+        Assert.True(back.GetRecord(ret.AutoID, WorkingDate, 1001))
+        Assert.Equal(700101, back.ChqNo)
+    End Sub
+
     ' An authorised customer with a passed SB account (type 10).
     Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
         Dim no As Integer = NewCustomer(1001, name)
