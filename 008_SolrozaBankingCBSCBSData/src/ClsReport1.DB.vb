@@ -260,9 +260,9 @@ Partial Public Class ClsReport1
                 End If
             End If
 
-            ' The date steps one calendar month at a time, keeping its day. From 1 Jan to 31 Mar
-            ' the loop reads TrnJan, TrnFeb and TrnMar of that year.
-            mFromDate = DateAdd(DateInterval.Month, 1, mFromDate)
+            ' The next month is entered on its 1st, so the month of mToDate is read too. From
+            ' 15 Jan to 10 Mar the loop reads TrnJan, TrnFeb and TrnMar of that year.
+            mFromDate = DateAdd(DateInterval.Month, 1, New Date(mFromDate.Year, mFromDate.Month, 1))
         End While
 
         ' Daily rows are added only when the range ends on the branch's working date.
