@@ -125,9 +125,9 @@ Partial Public Class ClsReport2
                             If ExecuteScalar("select count(name) from sysobjects where name='" & mTrnTable & "' and xtype='U'", True) > 0 Then
                                 mcommand = mcommand & " union all " & mSelectionString & " from " & mTrnTable & mFROMSource
                             End If
-                            ' DateAdd clamps to the month end. A start on the 31st moves to the
-                            ' 28th or 29th in February and stays on that day afterwards.
-                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, mstregdate)
+                            ' The next month is entered on its 1st, so the month of menregdate
+                            ' is read too.
+                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mstregdate.Year, mstregdate.Month, 1))
                         Loop
 
                         mcommand = mcommand & mOrderBySource
@@ -196,7 +196,7 @@ Partial Public Class ClsReport2
                             If ExecuteScalar("select count(name) from sysobjects where name='" & mTrnTable & "' and xtype='U'", True) > 0 Then
                                 mcommand = mcommand & " union all " & mSelectionString & " from " & mTrnTable & mFROMSource
                             End If
-                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, mstregdate)
+                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mstregdate.Year, mstregdate.Month, 1))
                         Loop
 
                         mcommand = mcommand & mOrderBySource
