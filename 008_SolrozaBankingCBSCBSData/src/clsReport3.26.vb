@@ -225,7 +225,7 @@ Partial Public Class clsReport3
                 sqlstr = " INSERT INTO " & strTmpTableName & " select trndate,branchcode,Acno,Depositnumber,status,type,crdr,amount,particulars,scrollid,tdbatchnumber,authorised,fundstrf From " & UnionTrnTableName & " where status = 0 and authorised = 1 and vouchertype <> 1054 and branchcode = " & mBranchcode
                 ExecuteQuery(sqlstr, False, 180)
             End If
-            mFromDate = DateAdd(DateInterval.Month, 1, mFromDate)
+            mFromDate = DateAdd(DateInterval.Month, 1, New Date(mFromDate.Year, mFromDate.Month, 1))
         Loop
 
         If mToDate = WorkingDate Then
