@@ -1912,7 +1912,7 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
                 End If
             End If
             ''dep fix add end
-            mFromDate = DateAdd(DateInterval.Month, 1, mFromDate)
+            mFromDate = DateAdd(DateInterval.Month, 1, New Date(mFromDate.Year, mFromDate.Month, 1))
         End While
         ' Today's rows are in dailytransactions, not in any month table, so they are added only
         ' when the range ends exactly on the branch working date.
