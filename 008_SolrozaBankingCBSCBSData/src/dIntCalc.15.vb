@@ -107,9 +107,9 @@ Partial Public Class dIntCalc
                 mIsTrnTableExists = True
 
             End If
-            ' DateAdd clamps to the month's last day, so Jan 31 steps to Feb 29 in a leap year.
-            ' From then on it steps to the 29th.
-            mFromDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, mFromDate)
+            ' The next month is entered on its 1st, so the loop test compares that day against
+            ' mToDate.
+            mFromDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mFromDate.Year, mFromDate.Month, 1))
         Loop
 
         If mIsTrnTableExists = True Then
