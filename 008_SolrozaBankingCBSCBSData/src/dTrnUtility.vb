@@ -899,7 +899,7 @@ EndFunction:
                 End If
                 Tables = True
             End If
-            mFromDate = DateAdd(DateInterval.Month, 1, mFromDate)
+            mFromDate = DateAdd(DateInterval.Month, 1, New Date(mFromDate.Year, mFromDate.Month, 1))
         End While
         ' When no month table is found, no view is created and the result is False. Any
         ' earlier view under this name was already dropped above.
