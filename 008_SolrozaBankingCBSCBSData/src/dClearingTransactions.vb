@@ -316,8 +316,8 @@ Partial Public Class dClearingTransactions
 
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                 sSql1 = " update AccountMaster A set (A.ClearBalance,A.PendingClg) = " & _
-                        " (Select Sum(c.Amount) + sum(A.ClearBalance) as ClearBalance," & _
-                        " sum(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
+                        " (Select Sum(c.Amount) + max(A.ClearBalance) as ClearBalance," & _
+                        " max(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
                         " From ClearingTransactions c " & _
                         " Where c.BranchCode = " & BranchID & _
                         " And c.TrnDate='" & GetDateStringForSQL(vrClgDate, False) & "'" & _
@@ -356,8 +356,8 @@ Partial Public Class dClearingTransactions
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
 
                 sSql1 = " update AccountMaster A set (A.ClearBalance,A.PendingClg) = " & _
-                        " (Select Sum(c.Amount) + sum(A.ClearBalance) as ClearBalance," & _
-                        " sum(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
+                        " (Select Sum(c.Amount) + max(A.ClearBalance) as ClearBalance," & _
+                        " max(A.PendingClg)- Sum(c.Amount) as PendingClg " & _
                         " From TrnClgMultipleCredit c" & _
                         " Where  c.Auto In (Select Auto From ClearingTransactions Where NVL(Status,0)=2 And Authorised=1 And LotNo>0 And " & _
                             "CreditMultiIndicator=1 And BranchCode=" & BranchID & " And Trndate='" & GetDateStringForSQL(vrClgDate, False) & "' And (LockTrn=0 Or LockTrn Is Null) " & sExtraWhere & ")" & _
