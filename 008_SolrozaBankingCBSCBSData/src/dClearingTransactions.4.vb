@@ -51,7 +51,7 @@ Partial Public Class dClearingTransactions
                     For j = 0 To intUB - 1
                         arTmp = Split(arDT(j), "^")
                         strWhere = strWhere & "(c.trndate='" & (Me.GetDateStringForSQL(arTmp(0), False) & "' and c.clgtype=" & arTmp(1)) & ") "
-                        If j <> UBound(arDT) - 1 Then
+                        If j <> intUB - 1 Then
                             strWhere = strWhere & " or "
                         Else
                             strWhere = strWhere & ")"
