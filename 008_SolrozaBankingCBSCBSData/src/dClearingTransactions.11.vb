@@ -55,8 +55,9 @@ Partial Public Class dClearingTransactions
             End If
 
             For i = 0 To iLoopCount - 1
-                ' The lot at the same position as the entry narrows that entry. iLotNo is not
-                ' reset, so entries beyond the last lot reuse the previous lot condition.
+                ' The lot at the same position as the entry narrows that entry. Entries beyond
+                ' the last lot get no lot condition of their own.
+                iLotNo = ""
                 If strLots <> "" Then
                     If arrLotNos.Length > i Then
                         iLotNo = " and  c.lotno = " & GetNumericInList(arrLotNos(i))
