@@ -210,7 +210,7 @@ Public Class dClientShareTransDet
     Public Function GetRecord(ByVal pAuto As Integer, ByVal mTrnDate As Object, Optional ByVal strSQL As String = "") As DataTable
         Try
             Dim sSql As String
-            If IsNothing(strSQL) Or strSQL <> "" Then
+            If Not IsNothing(strSQL) AndAlso strSQL <> "" Then
                 sSql = strSQL
             Else
                 ' Lines are matched to their header through TransAuto and TrnDate, in SrNo order.
