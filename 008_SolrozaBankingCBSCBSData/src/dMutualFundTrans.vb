@@ -12,7 +12,7 @@ Public Class dMutualFundTrans
     Public Function GetRecord(ByVal pAuto As Integer, ByVal mTrnDate As Object, Optional ByVal strSQL As String = "") As DataTable
         Try
             Dim sSql As String
-            If IsNothing(strSQL) Or strSQL <> "" Then
+            If Not IsNothing(strSQL) AndAlso strSQL <> "" Then
                 sSql = strSQL
             Else
                 sSql = GetSelectQuery(TableName) & " where Auto = " & pAuto & _
