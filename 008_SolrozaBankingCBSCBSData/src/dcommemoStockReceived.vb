@@ -118,7 +118,8 @@ Public Class dcommemoStockReceived
 
             sSql = " select c.Auto,c.CommemoCode,c.BranchCode,c.ReceivedDate,c.NoOfUnits,u.AlphaCode as Opr,c.EntryNode  from commemoStockReceived c LEFT OUTER JOIN Users u ON c.Opr = u.Code    Where " _
             & GetIsNullForSQL() & "(c.Status,0) = 0 and " _
-            & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & psubAdd
+            & GetIsNullForSQL() & "(c.Authorised,0) = 0  " _
+            & " and c.BranchCode = " & pBranchCode & " " & psubAdd
             rs = OpenDataTable(sSql, TableName, True)
             Return rs
         Catch ex As Exception
