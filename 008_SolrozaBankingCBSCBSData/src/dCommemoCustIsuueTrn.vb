@@ -75,7 +75,7 @@ Public Class dCommemoCustIsuueTrn : Inherits DataCommon
             End If
             Dim strsql As String = " select  Auto,DailyAuto,CommemoCode,BranchCode,TrnDate,NoOfUnits,Amount,IncomeAmount " & _
                                    " from CommemoCustIsuueTrn where " & GetIsNullForSQL() & "(Status,0) = 0 and " _
-                                   & GetIsNullForSQL() & "(Authorised,0) = 0 "
+                                   & GetIsNullForSQL() & "(Authorised,0) = 0 and BranchCode = " & BranchID
             rs = OpenDataTable(strsql, TableName, True)
             Return rs
         Catch ex As Exception
