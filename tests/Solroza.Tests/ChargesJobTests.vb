@@ -220,6 +220,27 @@ Public Class ChargesJobTests
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
     End Sub
 
+    ' An instrument commission pattern of a base 10 plus a percentage: 1% on 1000 gives 20; above
+    ' 1000 it is 1.8% rounded to tens, so 2000 gives 36 rounded to 40, 50 with the base.
+    <Fact>
+    Public Sub ACommissionAddsItsPercentageToTheBaseAndRoundsToTens()
+        Client.Run(AddressOf CommissionScenario)
+    End Sub
+
+    Private Shared Sub CommissionScenario()
+        Dim occ As EnumClass.ChargesPatternIdEnum = EnumClass.ChargesPatternIdEnum.OCC_Other
+        If Not New bCommission().CheckDuplicateRecord(occ, "J23 BASE PLUS") Then
+            For slab As Short = 1 To 2
+                Dim c As New bCommission With {.ChargesID = CShort(occ), .PaternCode = 91, .PaternName = "J23 BASE PLUS", .Slab = slab,
+                    .FromRS = If(slab = 1, 0D, 1000.01D), .ToRS = If(slab = 1, 1000D, 100000D), .Base = 10D,
+                    .Percentage = If(slab = 1, 1D, 1.8D), .Round = If(slab = 1, 0D, 10D), .Maximum = 1000D}
+                Assert.True(c.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Next
+        End If
+        Assert.Equal(20D, New bCommission().GetChargesAmount(occ, 91, 1000D))
+        Assert.Equal(50D, New bCommission().GetChargesAmount(occ, 91, 2000D))
+    End Sub
+
     ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5.
     <Fact>
     Public Sub AFlatServiceTaxWithAnAddOnItemIsWorkedOut()
