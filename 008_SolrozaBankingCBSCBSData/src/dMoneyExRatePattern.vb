@@ -52,8 +52,8 @@ Public Class dMoneyExRatePattern
             Dim nTmpSrNo As Object
             Dim pTime As TimeSpan
 
-            Dim pRateRecords() As String = pData.Split("|")
-            If pRateRecords.Length = 0 Then
+            Dim pRateRecords() As String = pData.Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries)
+            If pRateRecords.Length = 0 OrElse pData.Trim = "" Then
                 pErrorMessage = "No Data Found"
                 Return False
             End If
