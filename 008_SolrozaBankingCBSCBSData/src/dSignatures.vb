@@ -448,7 +448,7 @@ Public Class dSignatures
                     ' empty result.
                     intDeptCode = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
                     If intDeptCode > 0 Then
-                        strApp = " and u.userdeptcode=" & intDeptCode & " "
+                        strApp = " and a.operator in (select u.code from users u where u.userdeptcode=" & intDeptCode & ") "
                     Else
                         Return New DataTable
                     End If
@@ -528,7 +528,7 @@ Public Class dSignatures
             ' Status is left unqualified, which works because each case reads only Signatures
             ' a. A pSigType outside 1 to 4, or a DBType other than these two, leaves strSQL
             ' empty, and the statement built here then fails.
-            strSQL = strSQL & " and " & GetIsNullForSQL() & "(Status,0) <> 9 "
+            strSQL = strSQL & " and " & GetIsNullForSQL() & "(Status,0) <> 9 " & strApp
             GetAuthorisedList = OpenDataTable(strSQL, TableName, True)
 
         Catch ex As Exception
