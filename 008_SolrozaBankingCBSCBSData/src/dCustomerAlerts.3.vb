@@ -64,8 +64,8 @@ Partial Public Class dCustomerAlerts
             Else
                 ' A missing or empty CellNo counts as absent. With no matching row both values are
                 ' NULL, and the loop later turns SMS off for that customer.
-                Qry.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " & _
-                           " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                Qry.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
+                           " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                 ' This follows the same year rule as the Oracle branch. Example: convert(...,106)
                 ' cut to 6 characters gives "dd mon", and the year of the window is then appended.
                 Qry.Append(",case " & _
@@ -280,8 +280,8 @@ Partial Public Class dCustomerAlerts
                            " else cast(to_char(cu.AnniversaryDate,'dd-MON-') " & _
                            " || to_char(cp.ToDueDate,'yyyy') as date) end as NewAnniversaryDate ")
             Else
-                Qry.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " & _
-                           " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                Qry.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
+                           " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                 Qry.Append(",case " & _
                            " when cast(convert(varchar(6),cu.AnniversaryDate,106) " & _
                            " + cast(year(cp.FromDueDate) as varchar) as datetime) between cp.FromDueDate and cp.ToDueDate " & _
