@@ -45,10 +45,10 @@ Partial Public Class dCustomerAlerts
         sAlertAccounts.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, " & _
                               "CellProviderMaster P where C.ProviderId = P.Code and " & _
                               "C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and " & _
-                              "C.ProviderID > 0 ),  " & _
+                              "C.ProviderID > 0 order by C.CellNo, C.ProviderID ),  " & _
                               "ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where " & _
                               "C.ProviderId = P.Code and C.CustId = a.customernumber and " & _
-                              "isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                              "isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
       End If
 
       ' The left join keeps accounts with no account-level setting; their AcNo1 comes back null
@@ -227,10 +227,10 @@ Partial Public Class dCustomerAlerts
         sAlertAccounts.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, " & _
                               "CellProviderMaster P where C.ProviderId = P.Code and " & _
                               "C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and " & _
-                              "C.ProviderID > 0 ),  " & _
+                              "C.ProviderID > 0 order by C.CellNo, C.ProviderID ),  " & _
                               "ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where " & _
                               "C.ProviderId = P.Code and C.CustId = a.customernumber and " & _
-                              "isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                              "isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
       End If
 
       ' This method selects stock rows with Authorised 0 and a positive stock value, and drops
