@@ -24,7 +24,7 @@ Partial Public Class dCustomerAlerts
                 ' ''. rownum <= 1 keeps one row per subquery, like Top 1 in the other branch.
                 sqlStr.Append(" (Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as CellNo, (Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as ProviderId ")
             Else
-                sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ),  ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ),  ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
             End If
             sqlStr.Append(",cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
              " cuap.CustId Code1,cuap.IsLive IsLive1,cuap.EmailAlert EmailAlert1,cpOrg.IsLive IsLive2,cpOrg.EmailAlert EmailAlert2 " & _
@@ -168,7 +168,7 @@ NextRec:
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 sqlStr.Append(" (Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as CellNo, (Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as ProviderId ")
             Else
-                sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ),  ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ),  ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
             End If
             sqlStr.Append(",cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
              " cuap.CustId Code1,cuap.IsLive IsLive1,cuap.EmailAlert EmailAlert1,cpOrg.IsLive IsLive2,cpOrg.EmailAlert EmailAlert2 " & _
