@@ -161,10 +161,10 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             Else
                 sqlst.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P " & _
                                            "where C.ProviderId = P.Code and C.CustId = cu.code " & _
-                                           "and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " & _
+                                           "and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
                             " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P " & _
                                            "where C.ProviderId = P.Code and C.CustId = cu.code " & _
-                                           "and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                                           "and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
             End If
 
             ' CustTypeAlertParameters is inner-joined here, unlike the left join in
