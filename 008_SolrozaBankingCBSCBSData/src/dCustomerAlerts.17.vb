@@ -62,8 +62,8 @@ Partial Public Class dCustomerAlerts
                Else
                    ' The first qualifying cell row supplies both CellNo and ProviderId, which are
                    ' read by two separate subqueries.
-                   sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " _
-                                 & " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                   sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " _
+                                 & " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                    sqlStr.Append(",case " _
                                  & " when cast(convert(varchar(6),cu.AnniversaryDate,106) " _
                                  & " + cast(year(cp.FromDueDate) as varchar) as datetime) between cp.FromDueDate and cp.ToDueDate " _
@@ -229,8 +229,8 @@ Partial Public Class dCustomerAlerts
                If DBType = DataBaseTypeEnum.ORACLE Then
                    sqlStr.Append(" (Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as CellNo, (Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and " & GetIsNullForSQL() & "(C.CellNo,'0')<>'0' and C.ProviderID>0 and rownum <=1 ) as ProviderId ")
                Else
-                   sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ), " _
-                                 & " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 ) ")
+                   sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " _
+                                 & " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                End If
                ' A customer can have several alert-parameter rows, so MAX picks a single
                ' LangCode. Account-type defaults (apOrg) match on both AcType and CurrencyCode.
