@@ -58,10 +58,10 @@ Partial Public Class dCustomerAlerts
             Else
                 sSQL.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P " & _
                         "where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' " & _
-                        "and C.ProviderID > 0 ), " & _
+                        "and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
                         " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P " & _
                         "where C.ProviderId = P.Code and C.CustId = a.customernumber and isnull(C.CellNo,'')<>'' " & _
-                        "and C.ProviderID > 0 ) ")
+                        "and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
             End If
 
             ' The left join picks up an account-level override. A null AcNo1 means there is none,
