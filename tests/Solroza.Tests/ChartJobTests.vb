@@ -40,6 +40,14 @@ Public Class ChartJobTests
         Assert.True(rates.ValidateRate("USD", 84.5))
         ' A rate outside the currency's band is refused.
         Assert.False(rates.ValidateRate("USD", 90))
+        ' A client whose culture writes 84,5 has the rate checked the same way.
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(rates.ValidateRate("USD", 84.5))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
 
         Dim pattern As New bMoneyExRatePattern
         Assert.True(pattern.UpdateCurrencyRatePattern(1, "RETAIL", "USD^0.5^0.4^0.3^0.2|EUR^0.6^0.5^0.4^0.3", sMsg, 3, 1001, 1, #12/14/2026#, 0))
