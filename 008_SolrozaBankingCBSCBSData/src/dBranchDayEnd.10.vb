@@ -97,12 +97,14 @@ Partial Public Class dBranchDayEnd
                 ' Suffixing the names with the time to the second keeps a fresh name per call.
                 ' With hh, the same clock time in the morning and the afternoon yields the same
                 ' suffix. On SQL Server the # prefix makes the tables local to the session. On
-                ' Oracle they are ordinary tables, and the Finally block drops them.
+                ' Oracle they are ordinary tables shared by all sessions, so their names carry a
+                ' suffix unique to this call, and the Finally block drops them.
                 CBTable1 = "#CB1" & Now.ToString("ddMMyyhhmmss")
                 CBTable2 = "#CB2" & Now.ToString("ddMMyyhhmmss")
             Else
-                CBTable1 = "CB1" & Now.ToString("ddMMyyhhmmss")
-                CBTable2 = "CB2" & Now.ToString("ddMMyyhhmmss")
+                Dim vTblSuffix As String = System.Guid.NewGuid().ToString("N").Substring(0, 20).ToUpper()
+                CBTable1 = "CB1" & vTblSuffix
+                CBTable2 = "CB2" & vTblSuffix
             End If
             RsTemp = New DataTable
             ' Both SELECT INTO and CREATE TABLE AS fail if the target table already exists, so any
@@ -166,6 +168,8 @@ Partial Public Class dBranchDayEnd
                 End If
                 '30345
                 Dim isSDCB As Boolean = False
+                Dim strConsoleBal As String = ""
+                Dim strConsoleGrp As String = ""
                 Try
                     ' Appending "" turns a missing setting into an empty string, so ToUpper cannot
                     ' fail. The empty Catch leaves isSDCB False if configuration cannot be read.
@@ -218,6 +222,8 @@ Partial Public Class dBranchDayEnd
                     Else
                         SDCB_Cond = ",case (select basetype from accounts where acno=a.GLAccountNumber) when 1 then isnull((Select top 1 closingbalance from Balances where acno=a.GLAccountNumber and trndate<=m.trndate order by trndate desc),isnull((Select top 1 closingbalance from Balances where acno=a.GLAccountNumber and trndate>m.trndate order by trndate),(select closingbalance from branchglpl where acno=a.GLAccountNumber and branchcode=m.branchcode))) else isnull((Select top 1 closingbalance from Balances where acno=a.GLAccountNumber and trndate<=m.trndate order by trndate desc),isnull((Select top 1 closingbalance from Balances where acno=a.GLAccountNumber and trndate>m.trndate order by trndate),(select clearbalance from accountmaster where acno=a.GLAccountNumber))) end ClearBalance"
                     End If
+                    strConsoleBal = SDCB_Cond
+                    strConsoleGrp = ",m.branchcode,m.trndate"
                     ' Non-PL account types are totalled under AccountType.GLAccountNumber. The
                     ' currency join ensures a type's transactions go only to the GL account set up
                     ' for that currency.
@@ -315,23 +321,23 @@ Partial Public Class dBranchDayEnd
                 If pForGLPLConsole = True Then
 
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,SUM(M.amount) AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,COUNT(M.amount) AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf From " & strTrnTable & " M ,AccountType a,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=1 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,SUM(M.amount) AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,COUNT(M.amount) AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M ,AccountType a,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=1 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,SUM(M.amount) AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,COUNT(M.amount) AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf From " & strTrnTable & " M,AccountType a,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=2 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,SUM(M.amount) AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,COUNT(M.amount) AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M,AccountType a,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=2 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,SUM(M.amount) AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,COUNT(M.amount) AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=3 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,SUM(M.amount) AS crtrf,0 AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,COUNT(M.amount) AS vcrtrf,0 AS vdrcash,0 AS vdrclg,0 AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=3 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,SUM(M.amount) AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,COUNT(M.amount) AS vdrcash,0 AS vdrclg,0 AS vdrtrf From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=4 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,SUM(M.amount) AS drcash,0 AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,COUNT(M.amount) AS vdrcash,0 AS vdrclg,0 AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=4 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,SUM(M.amount) AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,COUNT(M.amount) AS vdrclg,0 AS vdrtrf From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=5 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,SUM(M.amount) AS drclg,0 AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,COUNT(M.amount) AS vdrclg,0 AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=5 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                     mSQLStr.Append(" Union All ")
-                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,SUM(M.amount) AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,COUNT(M.amount) AS vdrtrf From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=6 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
-                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber")
+                    mSQLStr.Append("Select M.AcType as AccountType,A.GLAccountNumber AS acno,0 AS crcash,0 AS crclg,0 AS crtrf,0 AS drcash,0 AS drclg,SUM(M.amount) AS drtrf,0 AS vcrcash,0 AS vcrclg,0 AS vcrtrf,0 AS vdrcash,0 AS vdrclg,COUNT(M.amount) AS vdrtrf " & strConsoleBal & " From " & strTrnTable & " M,AccountType a ,Accounts AM where M.Acno=AM.Acno and m.actype=am.actype and am.actype=a.code and am.currencycode=a.currencycode and m.currencycode=a.currencycode and M.AcType =a.code and " & strBranchCode & filterCondition & TrnDateStr & " crdr=6 AND " & GetIsNullForSQL() & "(M.Status,0)=0 AND M.Type>0 AND M.Type<26 AND M.amount<>0 And M.AcType in (1,2) AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2 ")
+                    mSQLStr.Append(" GROUP BY  M.AcType,A.GLAccountNumber" & strConsoleGrp)
                 End If
 
                 If DBType = DataBaseTypeEnum.SQLSERVER Then
@@ -394,6 +400,7 @@ Partial Public Class dBranchDayEnd
                     ' day.
                     strSQL.Append(" SELECT a.AcNo,a.Name,0.00 AS crcash, 0.00 as crclg, 0.00 as crtrf, 0.00 as crtot , 0.00 as drcash, 0.00 as drclg, 0.00 as drtrf, 0 as drtot, ")
                     strSQL.Append(" 0 as vcrcash, 0 as vcrclg, 0 as vcrtrf, 0 as vcrtot, 0 as vdrcash, 0 as vdrclg, 0 as vdrtrf, 0 as vdrtot, ")
+                    If isSDCB = True Then strSQL.Append(" NULL as clearBalance, ")
                     strSQL.Append(" A.IMFCode,ISNULL(c.ClosingBalance,0) AS ClosingBalance FROM Accounts A,BranchGLPL c WHERE a.AcNo=c.AcNo AND c.BranchCode=" & pBrCode & " AND a.AcNo NOT IN(SELECT AcNo from " & CBTable2 & ") ")
 
                     mSQLStr.Append("SELECT d.* INTO #tmpGLPLConsole FROM (" & strSQL.ToString & ") d")

@@ -33,8 +33,8 @@ Partial Public Class dCashTransfer
                 ' Each text field is padded with spaces and cut to its width, so longer names or
                 ' addresses are truncated. For the pin, keeping the characters from length-5 keeps
                 ' the last six, so pin 123 becomes 000123.
-                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & "'BRC' ||   " &
-                         Right("00" & CMon, 2) & " ||  " & Right("0000" & CYer, 4) & " ||  " & "'000001' ||   substr(b.Name || rpad(' ',80,' '),1,80) ||  substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " & "'xxxxxxxxxx' ||   substr(b.address1 || rpad(' ',45,' '),1,45) ||  substr(b.address2 || rpad(' ',45,' '),1,45) ||  substr(b.address3 || rpad(' ',45,' '),1,45) ||  substr(b.city || rpad(' ',45,' '),1,45) ||  substr(b.state || rpad(' ',45,' '),1,45) ||  substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))))-5 ) ||  " & "substr(b.Phone1 || rpad(' ',30,' '),1,30) ||  substr(b.Fax || rpad(' ',30,' '),1,30) ||  substr(b.Email || rpad(' ',50,' '),1,50)  as Col1 " & " from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
+                strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & "'BRC' ||   '" &
+                         Right("00" & CMon, 2) & "' ||  " & Right("0000" & CYer, 4) & " ||  " & "'000001' ||   substr(b.Name || rpad(' ',80,' '),1,80) ||  substr(b.BSRCode || rpad(' ',7,' '),1,7) ||  " & "'xxxxxxxxxx' ||   substr(b.address1 || rpad(' ',45,' '),1,45) ||  substr(b.address2 || rpad(' ',45,' '),1,45) ||  substr(b.address3 || rpad(' ',45,' '),1,45) ||  substr(b.city || rpad(' ',45,' '),1,45) ||  substr(b.state || rpad(' ',45,' '),1,45) ||  substr(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))), length(rpad(' ', 6, '0') || rtrim(ltrim(cast(b.Pin as varchar2(6)))))-5 ) ||  " & "substr(b.Phone1 || rpad(' ',30,' '),1,30) ||  substr(b.Fax || rpad(' ',30,' '),1,30) ||  substr(b.Email || rpad(' ',50,' '),1,50)  as Col1 " & " from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
             Else
                 ' Same 453-character layout built with LEFT/RIGHT padding; ISNULL turns missing
                 ' text into blanks of full width.
@@ -136,7 +136,7 @@ Partial Public Class dCashTransfer
                 ' and 19 zeros; appending the value and keeping the last 20 characters left-pads
                 ' it, so 12346 gives 20 characters ending in 12346.
                 strSQL = " Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " &
-                         " 'RAC' ||   " & Right("00" & CMon, 2) & " ||  " & Right("0000" & CYer, 4) &
+                         " 'RAC' ||   '" & Right("00" & CMon, 2) & "' ||  " & Right("0000" & CYer, 4) &
                          " ||  '000001' ||  " &
                          " substr(b.BSRCode || rpad(' ',7,' '),1,7) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " &
@@ -144,8 +144,8 @@ Partial Public Class dCashTransfer
                          " NVL(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then 'C' end  ,'Z') || " &
                          " NVL(case when  co.descr Like '%Individual%' then 'A' " &
                          "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " &
-                         " when  co.descr like '%Central/ State Government%' then 'C' " &
-                         " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') || " &
+                         " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " &
+                         " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') || " &
                          " to_char(a.OpeningDate,'DD') ||    " &
                          " to_char(a.OpeningDate,'MM') ||    " &
                          " to_char(a.OpeningDate,'YYYY') ||   " &
@@ -154,8 +154,8 @@ Partial Public Class dCashTransfer
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrTurnOver,0)  as number(10)),'.','') as varchar2(20)))))-19 ) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.CrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) || " &
                          " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(replace(cast(round(am.DrCashTurnOver,0)   as number(10)),'.','') as varchar2(20)))))-19 ) as Col1 " &
-                         " from  CBSTRN t, Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " &
-                         " where t.acno = a.acno and t.acno = am.acno and a.acno = am.acno and NVL(a.status,0) <> 9 " &
+                         " from  Accounts a ,BranchMaster B , AccountMaster am ,Customer c Left Outer Join Constitution co on co.code = c.Constitution " &
+                         " where a.acno in (select acno from CBSTRN) and a.acno = am.acno and NVL(a.status,0) <> 9 " &
                          "and NVL(a.Authorised,0)  = 0 and  a.branchCode = b.code and a.acno between " & pFAcno & " and " & pTAcno & " and c.Code = a.CustomerNumber "
             Else
                 If Not IsNothing(pDate) Then
@@ -248,7 +248,7 @@ Partial Public Class dCashTransfer
                                    "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
                                    "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
                                    "left(isnull(b.BSRCode,'') + space(7),7) +    " &
-                                   "Right('0000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
+                                   "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                    "left(isnull(a.Name,'') + space(80),80) +   " &
                                    "isnull(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then " &
                                    "'C' end  ,'Z')  +    " &
@@ -277,14 +277,14 @@ Partial Public Class dCashTransfer
                                "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
                                "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
                                "left(isnull(b.BSRCode,'') + space(7),7) +    " &
-                               "Right('0000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
+                               "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                "left(isnull(a.Name,'') + space(80),80) +   " &
                                "isnull(case  when  a.baseType = 2  then 'A' When  a.baseType = 3  then 'B' When a.baseType = 4  then " &
                                "'C' end  ,'Z')  +    " &
                                "isnull(case when  co.descr Like '%Individual%' then 'A' " &
                                "  when  co.descr like '%Legal Person/Entity Excluding%' then 'B' " &
-                               " when  co.descr like '%Central/ State Government%' then 'C' " &
-                               " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' end ,'Z') +   " &
+                               " when  co.descr like '%Central/ State Government Owned undertaking%' then 'D' " &
+                               " when  co.descr like '%Central/ State Government%' then 'C' end ,'Z') +   " &
                                "Right('00' + rtrim(ltrim(  isnull(convert(char(2),day(a.OpeningDate)),'')   ) ),2) +  " &
                                "Right('00' + rtrim(ltrim(  isnull(convert(char(2),month(a.OpeningDate)),'')  )),2) +  " &
                                "Right('0000' + rtrim(ltrim(  isnull(convert(char(4),year(a.OpeningDate)),'')  )),4) +  " &

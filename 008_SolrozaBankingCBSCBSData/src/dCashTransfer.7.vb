@@ -49,7 +49,7 @@ Partial Public Class dCashTransfer
                 ' 1-15: 'INP', month (2), year (4), '000001'.
                 mQry = "    Create Table " & TempTable & " as select cast(Rownum as Number(10)) AS Auto, " & _
                      " 'INP' || " & _
-                     "    " & Microsoft.VisualBasic.Right("00" & vMonth, 2) & " ||  " & Microsoft.VisualBasic.Right("0000" & vYear, 4) & " ||  '000001' || " & _
+                     "    '" & Microsoft.VisualBasic.Right("00" & vMonth, 2) & "' ||  " & Microsoft.VisualBasic.Right("0000" & vYear, 4) & " ||  '000001' || " & _
                      " substr((select nvl(BsrCode,' ') from Branchmaster where code = a.branchcode) || rpad(' ',7,' '),1,7) || " & _
                      " substr(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))), length(rpad(' ', 20, '0') || rtrim(ltrim(cast(a.Acno as varchar2(20)))))-19 ) || " & _
                      " 'A' || " & _
@@ -316,7 +316,7 @@ Partial Public Class dCashTransfer
                                     " substr(col1,264,8) as csvBdate, " & _
                                     " substr(col1,272,1) as csvGender, " & _
                                     " substr(col1,273,2) as csvNationality, " & _
-                                    " substr(col1,274,1) as csvIdType, " & _
+                                    " substr(col1,275,1) as csvIdType, " & _
                                     " substr(col1,276,10) as csvIdNumber ," & _
                                     " substr(col1,286,20) as csvAuthority ," & _
                                     " substr(col1,306,20) as csvPlace ," & _
@@ -367,7 +367,7 @@ Partial Public Class dCashTransfer
                                         " substring(col1,815,50) as csvEmail , " & _
                                         " substring(col1,865,10) as csvPan , " & _
                                         " substring(col1,875,30) as csvUIN , " & _
-                                        " substring(col1,895,1) as csvGender, " & _
+                                        " substring(col1,905,1) as csvGender, " & _
                                         " substring(col1,906,10) as csvBdate, " & _
                                         " substring(col1,916,1) as csvIdType," & _
                                         "substring(col1,917,20) as csvIdNumber ," & _
@@ -407,7 +407,7 @@ Partial Public Class dCashTransfer
                                         " substring(col1,815,50) as csvEmail , " & _
                                         " substring(col1,865,10) as csvPan , " & _
                                         " substring(col1,875,30) as csvUIN , " & _
-                                        " substring(col1,895,1) as csvGender, " & _
+                                        " substring(col1,905,1) as csvGender, " & _
                                         " substring(col1,906,10) as csvBdate, " & _
                                         " substring(col1,916,1) as csvIdType," & _
                                         "substring(col1,917,20) as csvIdNumber ," & _

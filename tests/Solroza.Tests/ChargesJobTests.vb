@@ -134,6 +134,31 @@ Public Class ChargesJobTests
         Assert.Equal(0D, ars.GetRunTimeChgForPatternSubPattern(sb, chg, Pattern, Exempt, plAcNo, 25, 1, Br))
     End Sub
 
+    ' The grade's savings charges copied to current accounts (11) are set for type 11, the savings ones
+    ' kept (the copy taken off after).
+    <Fact>
+    Public Sub AGradesChargesCopiedToAnotherTypeAreSetForThatType()
+        Client.Run(AddressOf CopyScenario)
+    End Sub
+
+    Private Shared Sub CopyScenario()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
+        ChequeBookCharge()
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim grade As Short = CShort(Val(branch.BranchGrade)), chg As Short = EnumCharges.ChargesEnum.chgChequebookIssueCharges
+        Dim copy As New bBrGradeAcTypeCharges
+        Try
+            Assert.True(copy.CopyEntries(grade, grade, "INR", "INR", 10, 11))
+            Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 11, chg))
+            Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 10, chg))
+        Finally
+            copy.CancelCopyEntries(grade, 11)
+        End Try
+    End Sub
+
     ' A slab that charges per unit and by block alike (1 a leaf; 5 a block of 10 leaves, none free): a
     ' book of 25 leaves takes the block charge on its 3 blocks, 15, not on the 25 leaves themselves.
     <Fact>
@@ -193,6 +218,27 @@ Public Class ChargesJobTests
         BlockSlabs()
         Dim pl As Double
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
+    End Sub
+
+    ' An instrument commission pattern of a base 10 plus a percentage: 1% on 1000 gives 20; above
+    ' 1000 it is 1.8% rounded to tens, so 2000 gives 36 rounded to 40, 50 with the base.
+    <Fact>
+    Public Sub ACommissionAddsItsPercentageToTheBaseAndRoundsToTens()
+        Client.Run(AddressOf CommissionScenario)
+    End Sub
+
+    Private Shared Sub CommissionScenario()
+        Dim occ As EnumClass.ChargesPatternIdEnum = EnumClass.ChargesPatternIdEnum.OCC_Other
+        If Not New bCommission().CheckDuplicateRecord(occ, "J23 BASE PLUS") Then
+            For slab As Short = 1 To 2
+                Dim c As New bCommission With {.ChargesID = CShort(occ), .PaternCode = 91, .PaternName = "J23 BASE PLUS", .Slab = slab,
+                    .FromRS = If(slab = 1, 0D, 1000.01D), .ToRS = If(slab = 1, 1000D, 100000D), .Base = 10D,
+                    .Percentage = If(slab = 1, 1D, 1.8D), .Round = If(slab = 1, 0D, 10D), .Maximum = 1000D}
+                Assert.True(c.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Next
+        End If
+        Assert.Equal(20D, New bCommission().GetChargesAmount(occ, 91, 1000D))
+        Assert.Equal(50D, New bCommission().GetChargesAmount(occ, 91, 2000D))
     End Sub
 
     ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5.
