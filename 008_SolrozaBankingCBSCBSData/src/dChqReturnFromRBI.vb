@@ -31,7 +31,7 @@ Public Class dChqReturnFromRBI
         Try
             ' One lookup per call. Added rows are numbered consecutively from that value, and
             ' other rows keep their Auto.
-            nxt = GetNextAutoNo("ChqReturnFromRBI")
+            nxt = GetNextAutoNo(TableName)
             For Each dr In dt.Rows
                 If dr.RowState = DataRowState.Added Then
                     dr("Auto") = nxt
