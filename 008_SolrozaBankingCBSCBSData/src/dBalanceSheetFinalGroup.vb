@@ -46,8 +46,9 @@ Public Class dBalanceSheetFinalGroup
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             Dim nextAutoNo As Long = GetNextAutoNo(TableName)
-            Dim nextCode As Long = GetNextCode(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("SubGroupCode", DataRowVersion.Original), dt.Rows(0)("SubGroupCode")))
-            Dim nextIndex As Long = GetNextIndex(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("SubGroupCode", DataRowVersion.Original), dt.Rows(0)("SubGroupCode")))
+            Dim subGroupCode As Object = If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("SubGroupCode", DataRowVersion.Original), dt.Rows(0)("SubGroupCode"))
+            Dim nextCode As Long = GetNextCode(subGroupCode)
+            Dim nextIndex As Long = GetNextIndex(subGroupCode)
 
             ' Example: sub-group 5 has highest FinalGroupCode 2 and highest IndexId 2, and the
             ' next Auto is 100. One added row gets Auto 100, code 3 and IndexId 3.

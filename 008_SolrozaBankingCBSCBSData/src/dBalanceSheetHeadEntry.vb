@@ -34,7 +34,7 @@ Public Class dBalanceSheetHeadEntry
             ' The display order is read for the first row's BalanceSheetType and then used for
             ' every added row, so one batch should share one type. dt needs at least one row,
             ' or Rows(0) throws.
-            Dim nextIndex As Long = GetNextIndex(dt.Rows(0)("BalanceSheetType", CType(IIf(dt.Rows(0).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Current), DataRowVersion)))
+            Dim nextIndex As Long = GetNextIndex(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("BalanceSheetType", DataRowVersion.Original), dt.Rows(0)("BalanceSheetType")))
 
             ' Example: the highest Code is 12 and the highest IndexId for that type is 4.
             ' Three added rows then get Codes 13, 14 and 15 and IndexIds 5, 6 and 7.

@@ -53,8 +53,9 @@ Public Class dBalanceSheetSubGroupMst
             ' to that group. For example, if group 3 has SubGroupCodes up to 4, two added rows get
             ' 5 and 6 and consecutive Auto values.
             Dim NextAutoNo As Int64 = GetNextAutoNo(TableName)
-            Dim nextCode As Int64 = GetNextCode(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId")))
-            Dim nextIndex As Int64 = GetNextIndex(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId")), False)
+            Dim groupId As Object = If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId"))
+            Dim nextCode As Int64 = GetNextCode(groupId)
+            Dim nextIndex As Int64 = GetNextIndex(groupId, False)
             For Each row As DataRow In dt.Rows
                 ' Only Added rows receive new numbers. Existing rows keep their Auto, SubGroupCode
                 ' and IndexId.

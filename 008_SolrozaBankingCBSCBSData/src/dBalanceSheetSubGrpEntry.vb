@@ -44,8 +44,9 @@ Public Class dBalanceSheetSubGrpEntry
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             Dim nextAutoNo As Long = GetNextAutoNo(TableName)
-            Dim nextCode As Long = GetNextCode(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId")))
-            Dim nextIndex As Long = GetNextIndex(If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId")))
+            Dim groupId As Object = If(dt.Rows(0).RowState = DataRowState.Deleted, dt.Rows(0)("GroupId", DataRowVersion.Original), dt.Rows(0)("GroupId"))
+            Dim nextCode As Long = GetNextCode(groupId)
+            Dim nextIndex As Long = GetNextIndex(groupId)
 
             ' Example: head 3 has highest SubGroupCode 7 and highest IndexId 7, and the next
             ' Auto is 40. Two added rows get Auto 40 and 41, codes 8 and 9, and IndexIds 8 and
