@@ -635,9 +635,8 @@ Partial Public Class dBranchDayEnd
             End If
 
             If pTrnDate < dtCurr Then
-                ' dtPrev is the calendar day before pTrnDate, not the previous working day. It is
-                ' also set at its declaration, so the live path uses the same day.
-                dtPrev = DateAdd("d", -1, pTrnDate)
+                ' dtPrev, set at its declaration, is the calendar day before pTrnDate, not the
+                ' previous working day.
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ' Same three-step fallback as above, computed already converted. prevDayData
