@@ -141,7 +141,7 @@ Partial Public Class dCashTransfer
 
                 If fyear = tyear And fmonth = tmonth Then
                     tableName = GetTrnMonthTableName(pFDate, True)
-                ElseIf Not fyear = tyear OrElse Not fmonth = tmonth OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
+                ElseIf Not fyear = tyear OrElse Not fmonth = tmonth Then
                     ' Exists may have some other table name. Hence it is dropped here specifically.
                     Try
                         Call DropTableExist("tmptable", True)

@@ -113,7 +113,7 @@ Partial Public Class dSTRCashTransfer
                 If strFYear = strTYear And strFMonthYear = strTMonthYear Then
                     'Creates table in database if it dosn't exist..
                     tblName = GetTrnMonthTableName(pFDate, True)
-                ElseIf strFYear <> strTYear OrElse strFMonthYear <> strTMonthYear OrElse pFDate <> WorkingDate And pTDate <> WorkingDate Then
+                ElseIf strFYear <> strTYear OrElse strFMonthYear <> strTMonthYear Then
                     'Drops Tables and Views existing in database if present...
                     Try
                         ' Leftovers from an earlier run are removed first. The names are fixed, so

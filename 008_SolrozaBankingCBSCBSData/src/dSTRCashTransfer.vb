@@ -127,7 +127,7 @@ Public Partial Class dSTRCashTransfer
                     If ftab = ttab And strFdate = strTdate Then
                         tabName = GetTrnMonthTableName(CDate(pFDate), True)
                     Else
-                        If ftab <> ttab OrElse strFdate <> strTdate OrElse (pFDate <> WorkingDate And pTDate <> WorkingDate) Then
+                        If ftab <> ttab OrElse strFdate <> strTdate Then
 
                             ' Leftovers from an earlier run are dropped first. A failure here,
                             ' such as the objects not existing, is ignored.
