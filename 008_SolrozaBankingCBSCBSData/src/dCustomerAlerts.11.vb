@@ -177,6 +177,7 @@ NextRow:
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             If rsAccounts IsNot Nothing Then
                 rsAccounts.Rows.Clear()
@@ -341,6 +342,7 @@ NextRow:
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             If rsAccounts IsNot Nothing Then
                 rsAccounts.Rows.Clear()
