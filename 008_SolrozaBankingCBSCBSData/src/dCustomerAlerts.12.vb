@@ -94,7 +94,7 @@ Partial Public Class dCustomerAlerts
                 End If
 
                 If Val(dtResults.Rows(intCount).Item("EmailAllowed").ToString) = 0 _
-                Or (dtResults.Rows(intCount).Item("EmailID").ToString.Trim.Length = 0 And dtResults.Rows(intCount).Item("EmailID").ToString.Trim = "@") Then
+                Or (dtResults.Rows(intCount).Item("EmailID").ToString.Trim.Length = 0 Or dtResults.Rows(intCount).Item("EmailID").ToString.Trim = "@") Then
                     dtResults.Rows(intCount).Item("EmailAlert1") = 0
                 End If
 
@@ -259,7 +259,7 @@ Partial Public Class dCustomerAlerts
             End If
 
             If Val(dtResults.Rows(0).Item("EmailAllowed").ToString) = 0 _
-            Or (dtResults.Rows(0).Item("EmailID").ToString.Trim.Length = 0 And dtResults.Rows(0).Item("EmailID").ToString.Trim = "@") Then
+            Or (dtResults.Rows(0).Item("EmailID").ToString.Trim.Length = 0 Or dtResults.Rows(0).Item("EmailID").ToString.Trim = "@") Then
                 dtResults.Rows(0).Item("EmailAlert1") = 0
             End If
             'Added check for Day Begin - 26 Oct 2010
