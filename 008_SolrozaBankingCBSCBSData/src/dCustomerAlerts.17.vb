@@ -186,6 +186,7 @@ Partial Public Class dCustomerAlerts
                End If
 
            Catch ex As Exception
+               Throw
            Finally
                ' On SQL Server, closing the connection discards the # temp table; other databases
                ' need the explicit drop.
