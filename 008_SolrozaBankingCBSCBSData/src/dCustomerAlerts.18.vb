@@ -85,6 +85,7 @@ Partial Public Class dCustomerAlerts
                         nvc.Add("ShortAcNo", Right(dt.Rows(j)("Acno").ToString, 6))
                         nvc.Add("CurrencyCode", dt.Rows(j)("CurrencyCode").ToString)
                         nvc.Add("currentbd", Val(dt.Rows(j)("currentbd") & "").ToString("0.00"))
+                        dr("Message") = GetPushSMSString(enumAlertType.LoanOverdue, nvc, CShort(Val(dt.Rows(j)("LangCode").ToString))) & ""
                         nvc.Clear()
                         nvc = Nothing
                         ' Fallback text for when no message has been set on the new row.
@@ -135,7 +136,7 @@ Partial Public Class dCustomerAlerts
 
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             If Not dt Is Nothing Then
                 dt.Rows.Clear()
@@ -155,10 +156,11 @@ Partial Public Class dCustomerAlerts
     End Sub
 
     ''' <summary>
-    ''' Queues maturity alerts for loans maturing exactly two months after wokingDate. AddMonths
-    ''' keeps the day of month and clamps it to the last day of a shorter target month, so several
-    ''' working dates can target the same maturity date; the LastExecutedUpto filter keeps those
-    ''' days from queuing the alert twice.
+    ''' Queues maturity alerts for loans maturing after two months past the previous working date
+    ''' (the day before wokingDate when there is none), up to two months past wokingDate, so dates
+    ''' after holidays or a shorter month are not skipped. AddMonths keeps the day of month and
+    ''' clamps it to the last day of a shorter target month, so the window can span several dates
+    ''' or none; the LastExecutedUpto filter keeps a date from queuing the alert twice.
     ''' </summary>
     Public Sub GenerateLoanMaturityAlerts(ByVal wokingDate As Date, ByVal pNode As Integer, ByVal pOpr As Integer)
         Dim sAlert As New StringBuilder
@@ -200,7 +202,8 @@ Partial Public Class dCustomerAlerts
                               " Where a.customernumber=cu.code and L.Acno = A.Acno And " & GetIsNullForSQL() & "(A.Status,0) <> 9 and A.Authorised=0  and A.AcType=ap.AcType and a.CurrencyCode=ap.CurrencyCode and ap.AcType=apOrg.AcType and ap.CurrencyCode=apOrg.CurrencyCode" & _
                               " and ap.AlertCode=apOrg.AlertCode " & _
                               " and (apOrg.LastExecutedUpto is null or L.loanmaturitydate > apOrg.LastExecutedUpto) " & _
-                              " and L.loanmaturitydate ='" & GetDateStringForSQL(wokingDate.AddMonths(2), False) & "'")
+                              " and L.loanmaturitydate >'" & GetDateStringForSQL(If(dPrvWorkingDate < wokingDate, dPrvWorkingDate, wokingDate.AddDays(-1)).AddMonths(2), False) & "'" & _
+                              " and L.loanmaturitydate <='" & GetDateStringForSQL(wokingDate.AddMonths(2), False) & "'")
             dt = OpenDataTable(sAlert.ToString, "", True)
             If dt.Rows.Count = 0 Then Exit Sub
             dAlert = New dAlerts(New dBankParameters().IsMobileServerEnable())
@@ -282,7 +285,7 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             ' On SQL Server, closing the connection discards the # temporary table. Other
             ' databases need an explicit drop.
