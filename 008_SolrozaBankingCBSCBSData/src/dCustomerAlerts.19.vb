@@ -137,6 +137,7 @@ Partial Public Class dCustomerAlerts
 
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' This runs on every exit, including the early Exit Sub paths and errors.
             If dtRecArr IsNot Nothing Then
@@ -196,8 +197,9 @@ Partial Public Class dCustomerAlerts
             NDR("CustomerNumber") = dtRecArr.Rows(0).Item("CustomerNumber")
             NDR("AcNo") = dtRecArr.Rows(0).Item("AcNo")
             NDR("MobileNumber") = dtRecArr.Rows(0).Item("CellNo")
-            ' The collection is empty, so the template gets no values to fill in.
+            ' The template gets the account number to fill in.
             Dim Values As New Specialized.NameValueCollection
+            Values.Add("AcNo", dtRecArr.Rows(0).Item("Acno").ToString)
             NDR("Message") = GetPushSMSString(AlertType.ACCOUNTOPENED, Values, CShort(Val(dtRecArr.Rows(0).Item("LangCode").ToString))) & ""
             Values.Clear()
             Values = Nothing
