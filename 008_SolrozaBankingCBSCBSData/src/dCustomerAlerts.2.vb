@@ -74,6 +74,7 @@ Partial Public Class dCustomerAlerts
 
         Catch exp As Exception
             cnClose()
+            Throw
         Finally
             If rsTmp IsNot Nothing Then
                 rsTmp.Rows.Clear()
@@ -137,6 +138,7 @@ Partial Public Class dCustomerAlerts
             End If
         Catch exp As Exception
             cnClose()
+            Throw
         Finally
             If rsTmp IsNot Nothing Then
                 rsTmp.Rows.Clear()
@@ -276,6 +278,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch exp As Exception
+            Throw
         Finally
             ' A SQL Server "#" table goes away with the connection. The Oracle table is a real
             ' table and must be dropped here.
