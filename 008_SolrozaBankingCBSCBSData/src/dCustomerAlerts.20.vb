@@ -152,7 +152,7 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             ' The null checks are needed because the early Exit Sub paths still run this Finally
             ' before the tables are assigned.
@@ -268,7 +268,7 @@ Partial Public Class dCustomerAlerts
                 UpdateDataTable(dtAcTypeAlertParameters, True)
             End If
         Catch ex As Exception
-
+            Throw
         Finally
             If Not dtMessagesToBeGeneratedSource Is Nothing Then dtMessagesToBeGeneratedSource.Rows.Clear()
             If Not dtMessagesToBeGeneratedSource Is Nothing Then dtMessagesToBeGeneratedSource.Clear()
