@@ -181,6 +181,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch ex As Exception
+            Throw
 
         Finally
             ' The Access branch closes the connection and does not drop the table. Other database
