@@ -55,6 +55,8 @@ Partial Public Class dCustomerAlerts
                 ' December into early January therefore puts a 1 January birthday in the later
                 ' year.
                 Qry.Append(",case " & _
+                           " when isdate(to_char(cu.BirthDate,'dd-MON-') || to_char(cp.FromDueDate,'yyyy')) = 0 " & _
+                           " then cast(to_char(cu.BirthDate,'dd-MON-') || to_char(cp.ToDueDate,'yyyy') as date) " & _
                            " when cast(to_char(cu.BirthDate,'dd-MON-') " & _
                            " || to_char(cp.FromDueDate,'yyyy') as date) between cp.FromDueDate and cp.ToDueDate " & _
                            " then cast(to_char(cu.BirthDate,'dd-MON-') " & _
@@ -69,6 +71,8 @@ Partial Public Class dCustomerAlerts
                 ' This follows the same year rule as the Oracle branch. Example: convert(...,106)
                 ' cut to 6 characters gives "dd mon", and the year of the window is then appended.
                 Qry.Append(",case " & _
+                           " when isdate(convert(varchar(6),cu.BirthDate,106) + ' ' + cast(year(cp.FromDueDate) as varchar)) = 0 " & _
+                           " then cast(convert(varchar(6),cu.BirthDate,106) + ' ' + cast(year(cp.ToDueDate) as varchar) as datetime) " & _
                            " when cast(convert(varchar(6),cu.BirthDate,106) " & _
                            " + cast(year(cp.FromDueDate) as varchar) as datetime) between cp.FromDueDate and cp.ToDueDate " & _
                            " then cast(convert(varchar(6),cu.BirthDate,106) " & _
@@ -77,14 +81,14 @@ Partial Public Class dCustomerAlerts
                            " + cast(year(cp.ToDueDate) as varchar) as datetime) end as NewBirthDate ")
             End If
 
-            Qry.Append(",cp.ToDueDate,cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
+            Qry.Append(",cp.ToDueDate,cpOrg.LastExecutedUpto,cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
                        " cuap.CustId Code1,cuap.IsLive IsLive1,cuap.EmailAlert EmailAlert1,cpOrg.IsLive IsLive2,cpOrg.EmailAlert EmailAlert2 " & _
                        " FROM Customer cu Left Outer Join customeralertparameters cuap on cu.code=cuap.custid and cuap.AlertCode=" & 33 & ", " & TmpTableLimitDaysId & " cp,CustTypeAlertParameters cpOrg " & _
                        " Where cu.basetype in (1,2,5) And " & GetIsNullForSQL() & "(cu.Status,0) <> 9 and cu.Authorised=0 " & _
                        " and " & GetIsNullForSQL() & "(cu.Death,0)=0 " & _
                        " and cu.basetype=cp.CustomerBaseType and cu.Customertype=cp.CustomerType" & _
                        " and cp.CustomerBaseType=cpOrg.CustomerBaseType and cp.Customertype=cpOrg.Customertype and cp.AlertCode=cpOrg.AlertCode " & _
-                       " and (cpOrg.LastExecutedUpto is null or cu.BirthDate > cpOrg.LastExecutedUpto) ")
+                       " and (cpOrg.LastExecutedUpto is null or cp.ToDueDate > cpOrg.LastExecutedUpto) ")
 
             Qry.Append(" and cu.BirthDate is not null ")
 
@@ -124,6 +128,7 @@ Partial Public Class dCustomerAlerts
             dtSal = objAAccount.GetRecord(-1, Nothing, Nothing)
             'Execute the alert code here
             For T As Integer = 0 To dt.Rows.Count - 1
+                If Not dt.Rows(T).IsNull("LastExecutedUpto") AndAlso CDate(dt.Rows(T)("NewBirthDate")) <= CDate(dt.Rows(T)("LastExecutedUpto")) Then Continue For
                 ' With no customer-specific row (Code1 is NULL from the left join), the customer
                 ' type's IsLive and EmailAlert settings apply instead.
                 If dt.Rows(T).IsNull("Code1") Then dt.Rows(T)("IsLive1") = dt.Rows(T)("IsLive2")
@@ -205,6 +210,7 @@ Partial Public Class dCustomerAlerts
 
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' On SQL Server the # table ends with its session. On Oracle the table is a plain
             ' table, so it has to be dropped here.
@@ -273,6 +279,8 @@ Partial Public Class dCustomerAlerts
                 ' The anniversary day and month go in FromDueDate's year if that date lies inside
                 ' the window, and otherwise in ToDueDate's year.
                 Qry.Append(",case " & _
+                           " when isdate(to_char(cu.AnniversaryDate,'dd-MON-') || to_char(cp.FromDueDate,'yyyy')) = 0 " & _
+                           " then cast(to_char(cu.AnniversaryDate,'dd-MON-') || to_char(cp.ToDueDate,'yyyy') as date) " & _
                            " when cast(to_char(cu.AnniversaryDate,'dd-MON-') " & _
                            " || to_char(cp.FromDueDate,'yyyy') as date) between cp.FromDueDate and cp.ToDueDate " & _
                            " then cast(to_char(cu.AnniversaryDate,'dd-MON-') " & _
@@ -283,6 +291,8 @@ Partial Public Class dCustomerAlerts
                 Qry.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " & _
                            " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                 Qry.Append(",case " & _
+                           " when isdate(convert(varchar(6),cu.AnniversaryDate,106) + ' ' + cast(year(cp.FromDueDate) as varchar)) = 0 " & _
+                           " then cast(convert(varchar(6),cu.AnniversaryDate,106) + ' ' + cast(year(cp.ToDueDate) as varchar) as datetime) " & _
                            " when cast(convert(varchar(6),cu.AnniversaryDate,106) " & _
                            " + cast(year(cp.FromDueDate) as varchar) as datetime) between cp.FromDueDate and cp.ToDueDate " & _
                            " then cast(convert(varchar(6),cu.AnniversaryDate,106) " & _
@@ -291,14 +301,14 @@ Partial Public Class dCustomerAlerts
                            " + cast(year(cp.ToDueDate) as varchar) as datetime) end as NewAnniversaryDate ")
             End If
 
-            Qry.Append(",cp.ToDueDate,cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
+            Qry.Append(",cp.ToDueDate,cpOrg.LastExecutedUpto,cu.EmailID,cu.wapallowed,cu.EmailAllowed,cuap.LangCode, " & _
                        " cuap.CustId Code1,cuap.IsLive IsLive1,cuap.EmailAlert EmailAlert1,cpOrg.IsLive IsLive2,cpOrg.EmailAlert EmailAlert2 " & _
                        " FROM Customer cu Left Outer Join customeralertparameters cuap on cu.code=cuap.custid and cuap.AlertCode=" & 34 & "," & TmpTableLimitDaysId & " cp,CustTypeAlertParameters cpOrg " & _
                        " Where cu.basetype in (1,2,5) And " & GetIsNullForSQL() & "(cu.Status,0) <> 9 and cu.Authorised=0 " & _
                        " and " & GetIsNullForSQL() & "(cu.Death,0)=0 and cu.Marital=1 " & _
                        " and cu.basetype=cp.CustomerBaseType and cu.Customertype=cp.CustomerType" & _
                        " and cp.CustomerBaseType=cpOrg.CustomerBaseType and cp.Customertype=cpOrg.Customertype and cp.AlertCode=cpOrg.AlertCode " & _
-                       " and (cpOrg.LastExecutedUpto is null or cu.AnniversaryDate > cpOrg.LastExecutedUpto) ")
+                       " and (cpOrg.LastExecutedUpto is null or cp.ToDueDate > cpOrg.LastExecutedUpto) ")
 
             Qry.Append(" and cu.AnniversaryDate is not null ")
 
@@ -333,6 +343,7 @@ Partial Public Class dCustomerAlerts
             dtSal = objAAccount.GetRecord(-1, Nothing, Nothing)
             'Execute the alert code here
             For T As Integer = 0 To dt.Rows.Count - 1
+                If Not dt.Rows(T).IsNull("LastExecutedUpto") AndAlso CDate(dt.Rows(T)("NewAnniversaryDate")) <= CDate(dt.Rows(T)("LastExecutedUpto")) Then Continue For
                 ' Without a customer-specific row, the customer type's settings apply.
                 If dt.Rows(T).IsNull("Code1") Then dt.Rows(T)("IsLive1") = dt.Rows(T)("IsLive2")
                 If dt.Rows(T).IsNull("Code1") Then dt.Rows(T)("EmailAlert1") = dt.Rows(T)("EmailAlert2")
@@ -402,6 +413,7 @@ Partial Public Class dCustomerAlerts
 
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' The # table ends with the session on SQL Server. On Oracle it has to be dropped.
             If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
