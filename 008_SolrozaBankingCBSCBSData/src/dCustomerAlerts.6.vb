@@ -8,7 +8,7 @@ Partial Public Class dCustomerAlerts
     ''' Queues a reminder for each standing instruction whose next maturity date falls inside the
     ''' due-date window for its account type and currency and after the last recorded run. Then it
     ''' moves LastExecutedUpto forward so the same instructions are not picked up again. Any
-    ''' exception is caught here, so the caller never sees a failure.
+    ''' exception is passed back to the caller once the cleanup has run.
     ''' </summary>
     Public Sub GenerateNextSIDueAlerts(ByVal pNode As Integer, ByVal pOpr As Integer)
         Dim sbAlertsQuery As New Text.StringBuilder
@@ -154,6 +154,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch ex As Exception
+            Throw
         Finally
             ' Closing the connection discards the session-local table. The other database type
             ' needs an explicit drop. Finally also runs on the early Exit Sub paths.
@@ -292,6 +293,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch ex As Exception
+            Throw
         Finally
             If DBType = 1 Then
                 Me.cnClose()
