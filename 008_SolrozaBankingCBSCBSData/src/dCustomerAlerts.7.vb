@@ -170,6 +170,7 @@ Partial Public Class dCustomerAlerts
         End If
       End If
     Catch ex As Exception
+      Throw
     Finally
       If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' Closing the connection also removes the # temp table.
@@ -339,6 +340,7 @@ Partial Public Class dCustomerAlerts
         End If
       End If
     Catch ex As Exception
+      Throw
     Finally
       If DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER Then
         ' Closing the connection also removes the # temp table.
