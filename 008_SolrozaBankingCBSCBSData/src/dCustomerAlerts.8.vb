@@ -312,6 +312,7 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
+            Throw
 
         Finally
             ' On SQL Server, closing the connection ends the session that owns the "#" table.
