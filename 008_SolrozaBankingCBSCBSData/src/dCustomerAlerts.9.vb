@@ -165,7 +165,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch ex As Exception
-            Exit Sub
+            Throw
         Finally
             If rsTransactions IsNot Nothing Then
                 rsTransactions.Rows.Clear()
@@ -322,7 +322,7 @@ Partial Public Class dCustomerAlerts
             End If
 
         Catch ex As Exception
-            Exit Sub
+            Throw
         Finally
             ' This runs on every exit path after the Try begins, including the early Exit Sub when
             ' no rows are found. Closing the connection on SQL Server removes the "#" table;
