@@ -186,6 +186,7 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
 
             ' This runs on the early Exit Sub paths too. Access closes the connection; other
@@ -360,6 +361,7 @@ Partial Public Class dCustomerAlerts
                 End If
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' This runs on the early exits too, to close the connection or drop the work table.
             If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
