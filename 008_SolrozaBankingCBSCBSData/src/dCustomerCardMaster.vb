@@ -60,9 +60,15 @@ Public Class dCustomerCardMaster : Inherits DataCommon
         Try
 
             ' New rows get a per-customer Code. Existing rows keep theirs.
+            Dim dicNextCode As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each dw As DataRow In dt.Rows
                 If dw.RowState = DataRowState.Added Then
-                    dw("Code") = GetNextCardCode(CInt(dw("CustNo")))
+                    Dim lgRowCustNo As Integer = CInt(dw("CustNo"))
+                    If Not dicNextCode.ContainsKey(lgRowCustNo) Then
+                        dicNextCode(lgRowCustNo) = GetNextCardCode(lgRowCustNo)
+                    End If
+                    dw("Code") = dicNextCode(lgRowCustNo)
+                    dicNextCode(lgRowCustNo) = dicNextCode(lgRowCustNo) + 1
                 End If
             Next
 
