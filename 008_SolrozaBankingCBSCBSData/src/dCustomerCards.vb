@@ -661,7 +661,7 @@ Public Class dCustomerCards
                  " left outer join CustomerCards cd on a.customernumber=cd.Custno and a.acno=cd.acno " & _
                  IIf(pCardNumber > 0, " and " & GetIsNullForSQL() & "(cd.cardnumber,0)=" & pCardNumber, "") & _
                  " and cd.CardProdStatus not in (2,3,4) " & _
-                 " where at.code=a.actype and at.currencycode=at.currencycode and at.AllowATM=1 and " & _
+                 " where at.code=a.actype and at.currencycode=a.currencycode and at.AllowATM=1 and " & _
                  " a.basetype in (2,3,4) and a.customernumber=" & pCustNo & " and processover=1 and a.status <> 9 Order by a.acno"
             Dim dtMem As DataTable = Me.OpenDataTable(lQuery)
             lQuery = ""
@@ -672,7 +672,7 @@ Public Class dCustomerCards
                  " left outer join CustomerCards cd on a.customernumber=cd.Custno and a.acno=cd.acno " & _
                  IIf(pCardNumber > 0, " and " & GetIsNullForSQL() & "(cd.cardnumber,0)=" & pCardNumber, "") & _
                  " and cd.CardProdStatus not in (2,3,4) " & _
-                 " where at.code=a.actype and at.currencycode=at.currencycode and at.AllowATM=1 and " & _
+                 " where at.code=a.actype and at.currencycode=a.currencycode and at.AllowATM=1 and " & _
                  " a.basetype in (2,3) and a.acno=s1.acno and processover=1 and a.status <> 9 Order by a.customernumber,a.acno"
             Dim dtAssoAc As DataTable = Me.OpenDataTable(lQuery)
             ' The signatory accounts (base types 2 and 3 only) are added to the accounts the
