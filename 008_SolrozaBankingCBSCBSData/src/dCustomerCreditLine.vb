@@ -36,11 +36,18 @@ Public Class dCustomerCreditLine
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
+            Dim nextNos As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each dr As DataRow In dt.Rows
                 If (dr.RowState = DataRowState.Added) Then
                     ' Only rows in the Added state get a number, just before the save. Modified
                     ' and deleted rows keep the number they already have.
-                    dr.Item("crlineno") = GetNextCrLineNo(dr.Item("CustNo"))
+                    Dim custNo As Integer = CInt(dr.Item("CustNo"))
+                    If nextNos.ContainsKey(custNo) Then
+                        nextNos(custNo) += 1
+                    Else
+                        nextNos(custNo) = GetNextCrLineNo(custNo)
+                    End If
+                    dr.Item("crlineno") = nextNos(custNo)
                 End If
             Next
             Return UpdateDataTable(dt, True)
@@ -189,9 +196,9 @@ Public Class dCustomerCreditLine
         Try
             ' The query text differs by database type. For any other DBType, sQuery stays empty.
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                sQuery = "select A.Acno,Sum(L.Amount),(Sum(L.Amount)/isNull((select FundedCapital from Customer c where c.code=" & lngCustNo & ") * (select sum(f.ClearBalance) from AccountMaster f where f.AcNo in (select d.Acno from Accounts d where d.Authorised=0 And d.Processover=1 And d.CustomerNumber=" & lngCustNo & ") and f.ClearBalance<0),1) ) as AmtUtilised,A.CurrencyCode from LimitAccount L,Accounts A where CustCrLineNo= " & intCrLineNo & " And A.Acno=L.Acno And A.CustomerNumber=" & lngCustNo & " And A.Authorised=0 And A.Processover=1 Group By A.Acno,A.CurrencyCode Order By A.Acno"
+                sQuery = "select A.Acno,Sum(L.Amount),(Sum(L.Amount)/nvl((select FundedCapital from Customer c where c.code=" & lngCustNo & ") * (select sum(f.ClearBalance) from AccountMaster f where f.AcNo in (select d.Acno from Accounts d where d.Authorised=0 And d.Processover=1 And d.CustomerNumber=" & lngCustNo & ") and f.ClearBalance<0),1) ) as AmtUtilised,A.CurrencyCode from LimitAccount L,Accounts A where CustCrLineNo= " & intCrLineNo & " And A.Acno=L.Acno And A.CustomerNumber=" & lngCustNo & " And A.Authorised=0 And A.Processover=1 Group By A.Acno,A.CurrencyCode Order By A.Acno"
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.SQLServer Then
-                sQuery = " select A.Acno,Sum(L.Amount),(sum(L.Amount)/nvl(max(B.FundedCapital) * max(C.ClearBalance),1)) as AmtUtilised,A.CurrencyCode from LimitAccount L,Accounts A,(select FundedCapital from Customer c where c.code=" & lngCustNo & ") B,(select sum(f.ClearBalance) as ClearBalance from AccountMaster f where f.AcNo in (select d.Acno from Accounts d where d.Authorised=0 And d.Processover=1 And d.CustomerNumber=" & lngCustNo & ") and f.ClearBalance<0) C Where CustCrLineNo = " & intCrLineNo & " And A.Acno=L.Acno And A.CustomerNumber=" & lngCustNo & " And A.Authorised=0 And A.Processover=1 Group By A.Acno,A.CurrencyCode Order By A.Acno"
+                sQuery = " select A.Acno,Sum(L.Amount),(sum(L.Amount)/isNull(max(B.FundedCapital) * max(C.ClearBalance),1)) as AmtUtilised,A.CurrencyCode from LimitAccount L,Accounts A,(select FundedCapital from Customer c where c.code=" & lngCustNo & ") B,(select sum(f.ClearBalance) as ClearBalance from AccountMaster f where f.AcNo in (select d.Acno from Accounts d where d.Authorised=0 And d.Processover=1 And d.CustomerNumber=" & lngCustNo & ") and f.ClearBalance<0) C Where CustCrLineNo = " & intCrLineNo & " And A.Acno=L.Acno And A.CustomerNumber=" & lngCustNo & " And A.Authorised=0 And A.Processover=1 Group By A.Acno,A.CurrencyCode Order By A.Acno"
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
@@ -227,7 +234,7 @@ Public Class dCustomerCreditLine
             ' base type 3, 4 or 5. A line appears once for each such account.
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 sqlStmt = "select a.custno,b.acNo,c.Name,a.bankcrlineNo,a.Startdate,a.EndDate, a.Amount as SancAmount" & _
-                               ",drawinpwr=(select sum(drawingpower) from limitaccount where acno=b.acno), " & _
+                               ",(select sum(drawingpower) from limitaccount where acno=b.acno) drawinpwr, " & _
                                "a.purpose1from, " & _
                                "(select descr from purpose where code=a.purpose1from and UPPER(langid) = " & CurrentCulturename & ") as Purpose1FromDes, " & _
                                "a.purpose1To, " & _
