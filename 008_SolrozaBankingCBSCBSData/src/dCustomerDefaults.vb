@@ -44,9 +44,8 @@ Public Class dCustomerDefaults
             End If
             Return OpenDataTable(sQ, TableName, True)
         Catch excp As Exception
-            ' Unlike the other methods, errors are swallowed here and Nothing is returned. Callers
-            ' must check for Nothing.
-            GetTypRecord = Nothing
+            ' As in the other methods, errors are wrapped and raised to the caller.
+            Throw LANVOVEXError(excp, "GetTypRecord", gModuleName, True)
         End Try
     End Function
     'Indent Level : 1
@@ -69,8 +68,8 @@ Public Class dCustomerDefaults
             End If
             Return OpenDataTable(sQ, TableName, True)
         Catch excp As Exception
-            ' Errors are swallowed and Nothing is returned, as in GetTypRecord.
-            GetTypRecordVis = Nothing
+            ' Errors are wrapped and raised to the caller, as in GetTypRecord.
+            Throw LANVOVEXError(excp, "GetTypRecordVis", gModuleName, True)
         End Try
 
     End Function
