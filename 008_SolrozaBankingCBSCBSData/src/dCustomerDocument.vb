@@ -151,8 +151,11 @@ Public Class dCustomerDocument
         Try
             sStrSubQuery = ""
 
+            Dim sIdList As String = GetSafeIdList(pCustNo)
+            If Not Regex.IsMatch(sIdList, "[0-9]") Then sIdList = "NULL"
+
             sStrCustType = " SELECT c.Code,c.DocumentName,c.Operator,c.Supervisor,c.CustDate,c.Individual,c.NonResidentCitizen,c.BusinessHouse,c.Trust,c.HighNetWorthIndividual,c.Status,c.Country,c.Society,c.DocumentCategory,c.CustomerTypeList,d.CustId,a.name " & _
-                           "  FROM CustomerDocument c , CustomerDocReceived d ,customer a where a.code = d.custid and c.Country = " & pcountry & "  and " & GetIsNullForSQL() & "(c.status,0) <>9  and c.code =d.code and d.ReceivedInd=1 and d.Authorised=1 and d.CustId in (" & GetSafeIdList(pCustNo) & ") "
+                           "  FROM CustomerDocument c , CustomerDocReceived d ,customer a where a.code = d.custid and c.Country = " & pcountry & "  and " & GetIsNullForSQL() & "(c.status,0) <>9  and c.code =d.code and d.ReceivedInd=1 and d.Authorised=1 and d.CustId in (" & sIdList & ") "
 
             sQuery = sStrCustType & sStrSubQuery
 
