@@ -284,9 +284,9 @@ Public Class dCustomerGroupMaster : Inherits DataCommon
             strsql = "select a.acno," & GetIsNullForSQL() & "(sum(amount),0) as limit, min(l.renewaldate) as lmtrenewaldate," & GetIsNullForSQL() & "(sum(drawingpower),0)- " & _
                       GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(sum(frozenamount),0) from frozenlimit f where f.acno=a.acno and '" & GetDateStringForSQL(pWorkingDate, False) & "' " & _
                       " between f.frozenfrom and f.frozenupto and f.authorised=1 and " & GetIsNullForSQL() & "(f.status,0)<>9),0) as drawingpower, min(docrenewaldate) as docrenewaldate, " & _
-                      GetIsNullForSQL() & "(sum(i.insuranceamount),0) as insurance,min(i.renewaldate) as insrenewaldate " & _
-                      " from limitaccount l left outer join insurancedetails i on " & _
-                      " l.acno=i.acno,accounts a " & _
+                      "(select " & GetIsNullForSQL() & "(sum(i.insuranceamount),0) from insurancedetails i where i.acno=a.acno) as insurance," & _
+                      "(select min(i.renewaldate) from insurancedetails i where i.acno=a.acno) as insrenewaldate " & _
+                      " from limitaccount l,accounts a " & _
                       " where a.acno=l.acno and a.customernumber in (" & pCustIds & ")" _
                       & " and " & GetIsNullForSQL() & "(l.status,0)<>9 group by a.acno order by a.acno "
             Return OpenDataTable(strsql, TableName, True)
