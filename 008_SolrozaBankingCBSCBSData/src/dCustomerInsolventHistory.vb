@@ -105,7 +105,7 @@ Public Class dCustomerInsolventHistory
         Try
             ' Returns this customer's entry-authorised record that is still waiting for its
             ' authority entry to be authorised.
-            sQuery = dbHelper.GetSelectQuery("customerinsolventhistory") & " where branchcode=" & lngBranchId & " and custno=" & lngCustNo & " and entryauthorised=1 and " & GetIsNullForSQL() & "(entrystatus,0)<>9 " & " and authorityentryautho=0 and authorityentrystatus<>9"
+            sQuery = dbHelper.GetSelectQuery("customerinsolventhistory") & " where branchcode=" & lngBranchId & " and custno=" & lngCustNo & " and entryauthorised=1 and " & GetIsNullForSQL() & "(entrystatus,0)<>9 " & " and authorityentryautho=0 and " & GetIsNullForSQL() & "(authorityentrystatus,0)<>9"
             dtResult = OpenDataTable(sQuery, TableName, True)
             Return dtResult
         Catch oExcp As Exception
