@@ -20,19 +20,25 @@ Public Class dCustomerPISDetails
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Try
             Dim flgUpdate As Boolean
-            ' The save runs once per row, and the first failed save returns False. An empty table
+            ' The save runs once for the whole table and returns its result. An empty table
             ' returns False because flgUpdate is never set.
+            Dim pAssigned As New System.Collections.Generic.List(Of String)
             For Each dr As DataRow In dt.Rows 'Assigned NriOcbCode for New Row Only
                 If dr.RowState = DataRowState.Added Then
                     ' The row's current NriOcbCode is passed as the seed. Only its first character
                     ' shapes the new code.
-                    dr("NriOcbCode") = GetNextNriOcbCode(dr("NriOcbCode"))
-                End If
-                flgUpdate = UpdateDataTable(dt, True)
-                If Not flgUpdate Then
-                    Return False
+                    Dim pPrefix As String = Left(dr("NriOcbCode").ToString.Trim, 1)
+                    Dim pCode As String = GetNextNriOcbCode(dr("NriOcbCode"))
+                    Do While pAssigned.Contains(pCode)
+                        pCode = pPrefix & (Val(Mid(pCode, pPrefix.Length + 1)) + 1).ToString("0000000")
+                    Loop
+                    pAssigned.Add(pCode)
+                    dr("NriOcbCode") = pCode
                 End If
             Next
+            If dt.Rows.Count > 0 Then
+                flgUpdate = UpdateDataTable(dt, True)
+            End If
             Return flgUpdate
         Catch oExcp As Exception
             Throw LANVOVEXError(oExcp, "InsertUpdateRecord", gModuleName, True)
@@ -64,7 +70,7 @@ Public Class dCustomerPISDetails
         Dim pNextValue As String
         Try
             If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
-                pSQLString = " Select NriOcbCode from CustomerPISDetails " & " where UPPER(NriOcbCode) like '" & Left(pCustomerName.Trim.ToUpper, 1).Replace("'", "''") & "%' and Rownum < 2 Order By NriOcbCode Desc "
+                pSQLString = " Select NriOcbCode from ( Select NriOcbCode from CustomerPISDetails " & " where UPPER(NriOcbCode) like '" & Left(pCustomerName.Trim.ToUpper, 1).Replace("'", "''") & "%' Order By NriOcbCode Desc ) where Rownum < 2 "
             Else
                 pSQLString = " Select top 1 NriOcbCode from CustomerPISDetails " & " where UPPER(NriOcbCode) like '" & Left(pCustomerName.Trim.ToUpper, 1).Replace("'", "''") & "%' Order By NriOcbCode Desc "
             End If
