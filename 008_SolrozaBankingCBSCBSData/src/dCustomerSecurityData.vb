@@ -230,7 +230,7 @@ Public Class dCustomerSecurityData
             ' Keeps only credit lines of the same customer whose drawing power is above the used
             ' amount, with nulls counting as 0. Drawing power 1000 with used 1000 is dropped; with
             ' used null it is kept.
-            sSQL &= " and securitycrlineno in (select securitycrlineno from customersecuritymaster where isnull(Drawingpower,0)-isnull(UsedAmount,0) > 0 and custno =CustomerSecurityData.custno) "
+            sSQL &= " and securitycrlineno in (select securitycrlineno from customersecuritymaster where coalesce(Drawingpower,0)-coalesce(UsedAmount,0) > 0 and custno =CustomerSecurityData.custno) "
             GetSecurityDataListForDisplayForBG = OpenDataTable(sSQL, TableName, True)
 
         Catch ex As Exception
