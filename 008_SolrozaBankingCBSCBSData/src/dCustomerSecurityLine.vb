@@ -41,7 +41,7 @@ Public Class dCustomerSecurityLine
         Dim ithRow As DataRow
         Try
             '1. Get the next number using the lookup
-            ithNext = GetNextSecCrLineNo(CInt(TableName))
+            ithNext = 0
             '2. Loop the rows and update the security line number with the next one 
             '   immediately after insert the row updates - But careful with the 
             '   eventuality of updates coming with added rows
@@ -49,6 +49,7 @@ Public Class dCustomerSecurityLine
                 ' Only added rows are numbered, in row order, so modified rows keep their numbers.
                 ' If the next number is 6, two added rows get 6 and 7.
                 If ithRow.RowState = DataRowState.Added Then
+                    If ithNext = 0 Then ithNext = GetNextSecCrLineNo(CInt(ithRow("CustNo")))
                     ithRow("SecurityCrLineNo") = ithNext
                     ithNext += 1
                 End If
@@ -219,13 +220,14 @@ Public Class dCustomerSecurityLine
         Dim sdNatures As New dSecurityNature
         Dim dtNatures As DataTable
         Try
+            Reject = True
             tmpCusrqty = ""
             If AuthoId = Enums.EnumClass.AuthoIDEnum.Create Then
                 ' Status 9 marks a rejected new line, and GetAvailableDrawingPower leaves such
                 ' lines out.
                 tmpCusrqty = "update customersecurityline set authorised=0,supervisor=" & iSpr & ",status=9"
             Else
-                If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion Then
+                If AuthoId = Enums.EnumClass.AuthoIDEnum.Deletion OrElse AuthoId = Enums.EnumClass.AuthoIDEnum.Modification Then
                     tmpCusrqty = "update customersecurityline set authorised=0,supervisor=" & iSpr
                 End If
             End If
