@@ -45,9 +45,10 @@ Public Class dCustomerSecurityMaster
 
         Try
             'In case of Insert Set SecurityCrLineNo as Max+1
-            lgSecCrLineNo = GetNextSecCrLineNo(dt.Rows(0)("CustNo"))
+            lgSecCrLineNo = 0
             For Each dr In dt.Rows
                 If dr.RowState = DataRowState.Added Then
+                    If lgSecCrLineNo = 0 Then lgSecCrLineNo = GetNextSecCrLineNo(dr("CustNo"))
                     dr("SecurityCrLineNo") = lgSecCrLineNo
                     lgSecCrLineNo = lgSecCrLineNo + 1
                 End If
