@@ -94,6 +94,7 @@ Public Class dCustomerSignatures
             blnUseSignServer = True
             strSql = "update customersignatures set authorised=1,supervisor='" & pSpr & "',AuthoNode=" & pAuthoNode & " where custno=" & pCustNo
             ExecuteQuery(strSql, , 180)
+            Pass = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Pass", gModuleName)
         Finally
