@@ -33,12 +33,13 @@ Public Class dCustomerTypeControl
         Try
             Dim intNewValue As Integer
             Dim dr As DataRow
-            ' One value is fetched and not advanced, so every added row in dt is given this same
-            ' code.
+            ' One value is fetched and advanced after each use, so every added row in dt is given
+            ' its own code.
             intNewValue = GetNextCustType()
             For Each dr In dt.Rows
                 If dr.RowState = DataRowState.Added Then
                     dr("customertype") = intNewValue
+                    intNewValue = intNewValue + 1
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(dt)
