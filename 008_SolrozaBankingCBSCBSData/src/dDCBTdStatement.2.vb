@@ -161,7 +161,7 @@ Partial Public Class dDCBTdStatement
                             & " Status=case when a.status=9 then 9 else 1 end,t.accountname  " _
                             & " From Accounts A,Customer C,AccountType T " _
                             & " Where a.Customernumber = C.Code And A.AcType = T.Code " _
-                            & " and A.Status <>  9 " _
+                            & " and A.Status =  9 " _
                             & " And A.AcNo >= " & CStr(mFromAcno) & " And A.AcNo <=" & CStr(mToAcNo)
                 ElseIf mDateOpt = 3 Then
                     mSqlStr = "Select A.AcNo as AcNo,T.AlphaCode,A.Openingdate,A.ClosingDate,A.Name,C.Code, " _
@@ -170,7 +170,7 @@ Partial Public Class dDCBTdStatement
                             & " Status=case when a.status=9 then 9 else 1 end,t.accountname  " _
                             & " From Accounts A,Customer C,AccountType T " _
                             & " Where a.Customernumber = C.Code And A.AcType = T.Code " _
-                            & " and A.Status <>  9 " _
+                            & " and A.Status =  9 " _
                             & " And A.AcNo >= " & CStr(mFromAcno) & " And A.AcNo <=" & CStr(mToAcNo)
                 End If
             Else
@@ -180,7 +180,7 @@ Partial Public Class dDCBTdStatement
                         & " Status=case when a.status=9 then 9 else 1 end,t.accountname  " _
                         & " From Accounts A,Customer C,AccountType T " _
                         & " Where a.Customernumber = C.Code And A.AcType = T.Code " _
-                        & " and A.Status <>  9 " _
+                        & IIf(mDateOpt = 2 Or mDateOpt = 3, " and A.Status =  9 ", " and A.Status <>  9 ") _
                         & " And A.AcNo >= " & CStr(mFromAcno) & " And A.AcNo <=" & CStr(mToAcNo) _
                         & " and A.AcType >=" & CStr(mFromAcType) & " And A.AcType <=" & CStr(mToAcType)
             End If
