@@ -76,30 +76,30 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                 " FirstNo=case when b.basetype=5 then  " & _
                                 " (select count(*) from loandetails where Right(left((acno/1000000),7),3)=ac.actype" & _
                                 " and acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and  " & _
-                                "acc.status<>9) and (dueinstalment-Paidinstalment)=0  " & _
+                                "acc.status<>9) and (dueinstalment-Paidinstalment)>=0  " & _
                                 "and  (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(0)) & ") " & _
                                 " else (select count(*) from LimitAccount where Right(left((acno/1000000),7),3)=ac.actype and LimitAccount.status<>9 and ac.status<>9" & _
-                                " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')=0 " & _
+                                " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>=0 " & _
                                 " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(0)) & _
                                 " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "') end," & _
                                 " firstAmt=case when b.basetype=5 then" & _
                                 " (select sum((recprinciple)-(dueprinciple)) " & _
                                 " from loandetails where Right(left((acno/1000000),7),3)=ac.actype and" & _
                                 " acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and " & _
-                                " acc.status<>9) and (dueinstalment-Paidinstalment)=0 and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(0)) & " ) " & _
+                                " acc.status<>9) and (dueinstalment-Paidinstalment)>=0 and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(0)) & " ) " & _
                                 " else " & _
                                 " (select sum(am.ClearBalance) from accountmaster am,accounts acc where am.Acno=acc.Acno and " & _
                                 " Acc.actype=ac.actype and Acc.status<>9  and am.acno in (select acno from LimitAccount" & _
-                                " where Right(left((acno/1000000),7),3)=ac.actype and status<>9 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')=0" & _
+                                " where Right(left((acno/1000000),7),3)=ac.actype and status<>9 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>=0" & _
                                 " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & _
                                 Val(mUptomonth(0)) & " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')) end, " & _
                                 " firstAmtInt=case when b.basetype=5 then" & _
                                 "(select sum((recInterest)-(dueInterest))  from loandetails where Right(left((acno/1000000),7),3)=ac.actype and" & _
                                 " acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and " & _
-                                " acc.status<>9) and (dueinstalment-Paidinstalment)< " & Val(mUptomonth(0)) & ") " & _
+                                " acc.status<>9) and (dueinstalment-Paidinstalment)<= " & Val(mUptomonth(0)) & ") " & _
                                 " else (select sum(abs(AM.interestind7)) from AccountMaster AM,Accounts ACC where AM.acno=ACC.Acno and Acc.actype=b.code and Acc.status<>9" & _
                                 " and Am.acno in (select acno from LimitAccount" & _
-                                 " where Right(left((acno/1000000),7),3)=ac.actype and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<" & _
+                                 " where Right(left((acno/1000000),7),3)=ac.actype and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & _
                                  Val(mUptomonth(0)) & " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')) end, " & _
                                  " SecNo=case when b.basetype=5 then " & _
                                  " (select count(*) from loandetails where Right(left((acno/1000000),7),3)=ac.actype and" & _
@@ -108,8 +108,8 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                  " and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(1)) & ") " & _
                                  " else (select count(*) from LimitAccount where Right(left((acno/1000000),7),3)=ac.actype and acno in (select am.acno from accountmaster am,Accounts Acc where am.acno=acc.acno and " & _
                                  " acc.status<>9) and status<>9" & _
-                                 " and datediff(dd,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & Val(mUptomonth(0)) & _
-                                 " and datediff(dd,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
+                                 " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & Val(mUptomonth(0)) & _
+                                 " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
                                  " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "') end, SecAmt=case when b.basetype =5 then" & _
                                  " (select sum((recprinciple)-(dueprinciple))  from loandetails where Right(left((acno/1000000),7),3)=ac.actype" & _
                                  " and acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and " & _
@@ -117,8 +117,8 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                  " else " & _
                                  " (select sum(am.ClearBalance) from accountmaster am,accounts acc where am.Acno=acc.Acno and " & _
                                  " Acc.actype=ac.actype and Acc.status<>9  and am.acno in (select acno from LimitAccount" & _
-                                 " where acno/10000000=ac.actype and status<>9 and datediff(dd,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & _
-                                 Val(mUptomonth(0)) & " and datediff(dd,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
+                                 " where Right(left((acno/1000000),7),3)=ac.actype and status<>9 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & _
+                                 Val(mUptomonth(0)) & " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
                                  " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')) end," & _
                                  " SecAmtInt=case when b.basetype=5 then" & _
                                  " (select sum((recInterest)-(dueInterest))  from loandetails where Right(left((acno/1000000),7),3)=ac.actype and " & _
@@ -126,7 +126,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                  "acc.status<>9) and (dueinstalment-Paidinstalment)>" & Val(mUptomonth(0)) & " and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(1)) & ") " & _
                                  " else (select sum(abs(AM.interestind7)) from AccountMaster AM,Accounts ACC where AM.acno=ACC.Acno and Acc.actype=b.code and Acc.status<>9 and Am.acno in (select acno from LimitAccount where" & _
                                  " Right(left((acno/1000000),7),3)=ac.actype and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & _
-                                 Val(mUptomonth(0)) & " and datediff(dd,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
+                                 Val(mUptomonth(0)) & " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(1)) & _
                                  " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')) end," & _
                                  " ThirdNo= case when b.basetype=5 then " & _
                                  " (select count(*) from loandetails where Right(left((acno/1000000),7),3)=ac.actype and" & _
@@ -193,7 +193,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                    "(select sum((recprinciple)-(dueprinciple))  from loandetails where (Right(left((acno/1000000),7),3)=ac.actype and acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and  " & _
                                    "acc.status<>9) and (dueinstalment-Paidinstalment)>" & Val(mUptomonth(4)) & " and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(5)) & ")) " & _
                                    " else  (select sum(M.ClearBalance) from accountmaster M,Accounts N where M.acno=N.acno and  N.actype=ac.actype and N.status<>9  and M.acno in (select acno from LimitAccount" & _
-                                   " where Right(left((acno/1000000),7),3)=ac.actype and status<>9 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>10 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & Val(mUptomonth(4)) & " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(5)) & ")) end," & _
+                                   " where Right(left((acno/1000000),7),3)=ac.actype and status<>9 and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')>" & Val(mUptomonth(4)) & " and datediff(mm,Renewaldate,'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')<=" & Val(mUptomonth(5)) & " and Renewaldate<'" & CStr(mWorkingDate.ToString(SQLDATEFORMAT(False))) & "')) end," & _
                                    " SixAmtInt=case when b.baseType=5 then" & _
                                    " (select sum((recInterest)-(dueInterest))  from loandetails where Right(left((acno/1000000),7),3)=ac.actype and acno in (select am.acno from accountmaster am,accounts acc where am.acno=acc.acno and " & _
                                    " acc.status<>9) and (dueinstalment-Paidinstalment)>" & Val(mUptomonth(4)) & " and (dueinstalment-Paidinstalment)<=" & Val(mUptomonth(5)) & ") " & _
@@ -211,7 +211,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                 ' same report fields serve every option. Only loandetails is read, so limit
                 ' accounts never appear in these reports. Loans are matched to a code through
                 ' the AccountCodes column named by mColName, which is pasted into the text
-                ' as-is. The first bucket takes values strictly below the first threshold. The
+                ' as-is. The first bucket takes values up to the first threshold. The
                 ' amount sums skip loans whose difference is zero but the counts do not, so a
                 ' bucket can show a count with no amount. Unlike option 1, there is no
                 ' basetype column.
@@ -219,14 +219,14 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                        " FirstNo=(select count(*) from loandetails where" & _
                                        " acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno" & _
                                        " and AM.Acno=AD.Acno and ad." & mColName & "= b.code and Acc.status<>9 )" & _
-                                       " and (DueInstalment-Paidinstalment)< " & Val(mUptomonth(0)) & ") , " & _
+                                       " and (DueInstalment-Paidinstalment)<= " & Val(mUptomonth(0)) & ") , " & _
                                        " firstAmt=((select sum((recprinciple)-(dueprinciple))" & _
                                        " from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno" & _
-                                       " and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)<" & Val(mUptomonth(0)) & _
+                                       " and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)<=" & Val(mUptomonth(0)) & _
                                        "  and (recprinciple+reccharges)-(dueprinciple+duecharges)<>0 )), " & _
                                        " firstAmtInt=((select sum((recInterest)-(dueInterest))" & _
                                        " from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno" & _
-                                       " and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)<" & Val(mUptomonth(0)) & _
+                                       " and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)<=" & Val(mUptomonth(0)) & _
                                        "  and (recInterest)-(dueInterest)<>0 )), SecNo=(select count(*) from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where " & _
                                        "AM.Acno=Acc.Acno and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)>" & Val(mUptomonth(0)) & _
                                        " and (dueInstalment-Paidinstalment)<=" & Val(mUptomonth(1)) & "  ) , " & _
@@ -259,7 +259,7 @@ Partial Public Class dDCBTdStatement ' CLASS FOR DCB TERM DEPOSITE TABLE
                                        " FiveNo=(select count(*) from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno " & _
                                        "and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)>" & Val(mUptomonth(3)) & _
                                        "and (dueInstalment-Paidinstalment)<=" & Val(mUptomonth(4)) & "   ) , " & _
-                                       "  fiveAmt=((select sum((recprinciple)-(dueprinciple+duecharges+dueInterest)) from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno " & _
+                                       "  fiveAmt=((select sum((recprinciple)-(dueprinciple)) from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno " & _
                                        "and AM.Acno=AD.Acno and ad." & mColName & "= b.code and  ACC.status<>9 ) and (dueInstalment-Paidinstalment)>" & Val(mUptomonth(3)) & _
                                        "and (dueInstalment-Paidinstalment)<=" & Val(mUptomonth(4)) & "  and (recprinciple+reccharges)-(dueprinciple+duecharges)<>0 )), " & _
                                        "  fiveAmtInt=((select sum((recInterest)-(dueInterest)) from loandetails where acno in (select AM.acno from accountmaster AM,Accounts Acc,AccountCodes AD where AM.Acno=Acc.Acno " & _
