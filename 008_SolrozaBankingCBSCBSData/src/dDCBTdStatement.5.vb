@@ -64,6 +64,8 @@ Partial Public Class dDCBTdStatement
                 CType(myRep.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
                 CType(myRep.m_Report.ReportDefinition.ReportObjects("txtSelection"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Date During :- " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
 
+            Else
+                Return Nothing
             End If
             blnData = True
             Return myRep.m_Report
@@ -122,7 +124,7 @@ Partial Public Class dDCBTdStatement
                         " B.Code = D.AcType and  " & _
                         " a.acno= d.acno and l.acno = a.acno" & _
                         " And b.basetype = 5  And d.Status <> 9 and a.Clearbalance<>0  and m.acno =* a.acno " & _
-                        " and D.Customernumber >= 1 and  D.Customernumber <= 999999  order by loanhead,a.acno "
+                        " and D.Customernumber >= " & mStartCustNo & " and  D.Customernumber <= " & mEndCustNo & "  order by loanhead,a.acno "
 
             ElseIf mRptOption = 0 Then
                 'A/c Type Wise
@@ -231,9 +233,9 @@ Partial Public Class dDCBTdStatement
             End If
             If blnRes = True Then
                 myRep.m_Report.Database.Tables(0).SetDataSource(dt)
-                ' Only option 0 is labelled as account type wise. Options 1 and 2 both get the
-                ' security wise label.
-                CType(myRep.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mReportTitle & " As On : " & mWorkingDate.ToString("dd/MM/yyyy") & " " & IIf(mRptOption = 0, " A/C Type wise", " Security wise")
+                ' Option 0 is labelled as account type wise, option 2 as customer wise and option 1
+                ' as security wise.
+                CType(myRep.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mReportTitle & " As On : " & mWorkingDate.ToString("dd/MM/yyyy") & " " & IIf(mRptOption = 0, " A/C Type wise", IIf(mRptOption = 2, " Customer wise", " Security wise"))
                 CType(myRep.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(myRep.m_Report.ReportDefinition.ReportObjects("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mUserId & " / " & mTerminalId
                 ' The selection line always prints the passed customer range, including for option
