@@ -48,7 +48,7 @@ Partial Public Class dDCBTdStatement
             strSQL = "Select Distinct T.AccountName as LoanHead, C.Code as CustomerNumber, A.Acno,A.acno as AcNo1," _
                    & "T.AlphaCode,C.Name,  C.MemberNo, C.NoOfShares,C.sex, C.ResAddress1 as RAdd1, " _
                    & " C.ResAddress2 as RAdd2, " _
-                   & " C.ResAddress2 as RAdd3, " _
+                   & " C.ResAddress3 as RAdd3, " _
                    & " C.ResCity as RCity, C.ResPin as RPin, O.Descr as Occupation, p.Descr as Purpose, " _
                    & " ct.Descr as Category, NPA.Descr as NPAStatus, m.NPADate," _
                    & "L.NumberOfInst,  L.InstalmentAmount, L.InstallmentType," _
@@ -202,7 +202,7 @@ Partial Public Class dDCBTdStatement
                         & " and d.TrnDate between '" & mFromDate.ToString(SQLDATEFORMAT(False)) & "' and '" _
                         & mToDate.ToString(SQLDATEFORMAT(False)) & "'"
 
-                        strTrnSQL = strTrnSQL & " union all Select d.TrnDate , T.Instrumentfrom as ACNo, d.CrDr, d.Amount, d.VoucherType,-- clgcrvchrrefer, 0 as OpeningBalance,d.acno as ACN,d.type,T.Instrumentfrom " _
+                        strTrnSQL = strTrnSQL & " union all Select d.TrnDate , T.Instrumentfrom as ACNo, d.CrDr, d.Amount, d.VoucherType,L.RecPrinciple,L.RecInterest,L.RecPenal,L.RecCharges, 0 as OpeningBalance,d.acno as ACN,d.type,T.Instrumentfrom " _
                         & " from dailyTransactions D Left Outer join TrnRemitDetails T" _
                         & " on D.Acno=T.instrumentfrom " _
                         & " Left Outer join TrnLoanDetails  L on D.Acno=L.Acno " _
@@ -235,7 +235,7 @@ Partial Public Class dDCBTdStatement
                     'To fetch opening balance for the selected period
                     strWhere = "Select Isnull(ClosingBalance,0) as OpeningBalance From Balances " _
                                     & "Where trnDate = '" & DateAdd(DateInterval.Day, -1, _
-                                    CType(mFromDate, DateTime)) & "' and Acno=" _
+                                    CType(mFromDate, DateTime)).ToString(SQLDATEFORMAT(False)) & "' and Acno=" _
                                     & CStr(lngAccNo)
                     ' The opening balance is the closing balance recorded for the day before the
                     ' period starts. For example, a period starting 1 April reads the balance row
@@ -252,7 +252,7 @@ Partial Public Class dDCBTdStatement
 
                     With rsTemp
                         rsTemp = OpenDataTable(strTrnSQL, "", True)
-                        If rsTemp.Rows.Count = 1 Then
+                        If rsTemp.Rows.Count > 0 Then
                             For j = 0 To rsTemp.Rows.Count - 1
                                 dr = rsLnTrn.NewRow
                                 dr("OpeningBalance") = dblBalance
@@ -267,7 +267,7 @@ Partial Public Class dDCBTdStatement
                                 ' when the row was posted to the loan itself.
                                 If GetBaseType(dr("AcNo")) = 5 Then
                                     If dr("AcNo") = rsTemp.Rows(j)("acn") Then
-                                        If dr("VoucherType") = 24 And dr("Type") = 26 Then
+                                        If dr("VoucherType") = 24 And rsTemp.Rows(j)("Type") = 26 Then
                                             dr("recprinciple") = 0
                                             dr("recinterest") = rsTemp.Rows(j)("Amount")
                                             dr("RecPenal") = 0
@@ -337,11 +337,11 @@ Partial Public Class dDCBTdStatement
                     If IsNothing(rsTLnTrn) Then
                         Exit Function
                     End If
-                    rsTLnTrn = OpenDataTable(strSql2, "", True)
+                    If rsTLnTrn.Columns.Count = 0 Then rsTLnTrn = OpenDataTable(strSql2, "", True)
 
                     With rsLnTrn
-                        If rsTLnTrn.Rows.Count = 1 Then
-                            If mNilStatPrint = True Then
+                        If .Rows.Count > 0 Then
+                            If mNilStatPrint = True And rsLnDefNillPrint.Columns.Count = 0 Then
                                 For intCol = 0 To rsLnDef.Columns.Count - 1
                                     With rsLnDefNillPrint
                                         .Columns.Add(rsLnDef.Columns(intCol).ColumnName, rsLnDef.Columns(intCol).DataType)
@@ -352,9 +352,9 @@ Partial Public Class dDCBTdStatement
                             Dim DRR As DataRow
                             DRR = rsTLnTrn.NewRow
 
-                            For intRow = 1 To rsLnTrn.Rows.Count - 1
+                            For intRow = 0 To rsLnTrn.Rows.Count - 1
 
-                                For Each DRR In rsTLnTrn.Rows
+                                DRR = rsTLnTrn.NewRow
 
                                     DRR("OpeningBalance") = .Rows(intRow)("OpeningBalance")
                                     DRR("Trndate") = .Rows(intRow)("Trndate")
@@ -370,12 +370,12 @@ Partial Public Class dDCBTdStatement
                                     DRR("intApplyTillDate") = .Rows(intRow)("intApplyTillDate")
                                     DRR("Type") = .Rows(intRow)("Type")
                                     DRR("InstrumentFrom") = .Rows(intRow)("InstrumentFrom")
-                                    .Rows.Add(DRR)
+                                    rsTLnTrn.Rows.Add(DRR)
 
-                                Next
                             Next
                             UpdateDataTable(rsTLnTrn)
                         Else
+                            rsTLnTrn.Rows.InsertAt(rsTLnTrn.NewRow, 0)
                             rsTLnTrn.Rows(0)("OpeningBalance") = dblBalance
                             rsTLnTrn.Rows(0)("Trndate") = mToDate.ToString(SQLDATEFORMAT(False))
                             rsTLnTrn.Rows(0)("AcNo") = lngAccNo
@@ -413,7 +413,7 @@ Partial Public Class dDCBTdStatement
             strSQL = "Select  N.AcNo As Acno,N.LienForAccount As LoanAc1," _
                     & "N.DepositNumber,  " _
                     & "DepositAlpha=(Select AlphaCode From AccountType Where Code = D.Scheme)," _
-                    & "-- D.Name As DepName, D.DepositAmount,D.DepositDate,D.ReceiptNumber,D.MaturityDate," _
+                    & "/* D.Name As DepName, D.DepositAmount,D.DepositDate,D.ReceiptNumber,D.MaturityDate, */" _
                     & " N.LienForAccount As LoanAc,  LoanName=(Select AccountName From AccountType Where Code in" _
                     & "(Select Q.AcType From AccountMaster P ,Accounts Q where P.acno=Q.Acno and Q.Acno=N.LienForAccount)), " _
                     & " LoanAlpha=(Select AlphaCode From AccountType Where Code in" _
@@ -442,7 +442,7 @@ Partial Public Class dDCBTdStatement
             ' For example, 1000 principal and 50 interest give 1050. The rows are sorted by
             ' instalment date.
             strSql2 = "Select L.Acno,L.InstalmentDate As DueDate," _
-                    & "InstallmentAmount =(Isnull(L.BalancePrincipal,0) + Isnull(L.Interest,0))  From LoanRepaymentsSchedule L Left Outer join AccountMaster A On L.Acno = A.Acno "
+                    & "InstallmentAmount =(Isnull(L.BalancePrincipal,0) + Isnull(L.Interest,0))  From LoanRepaymentsSchedule L Left Outer join AccountMaster A On L.Acno = A.Acno Left Outer join Accounts G On L.Acno = G.Acno "
 
             If mReportOption = 1 Then
                 strSql2 = strSql2 & " Where L.Acno BETWEEN " & mFromAcNo & " AND " & mToAcNo
@@ -463,7 +463,7 @@ Partial Public Class dDCBTdStatement
                     & " from GoldSecurityView a " _
                     & " Left Outer join AccountMaster b on a.acno = b.acno " _
                     & " Left Outer join Accounts g on g.acno = B.Acno " _
-                    & " Left Outer join Accounttype c on a.acno = c.Code " _
+                    & " Left Outer join Accounttype c on g.AcType = c.Code " _
                     & " Left Outer join limitAccount l on a.acno = l.acno and l.limitnumber = a.limitnumber " _
                     & " where l.Status <> 9 And g.status <> 9 "
 
@@ -518,9 +518,9 @@ Partial Public Class dDCBTdStatement
                     objLn.m_Report.Database.Tables(0).SetDataSource(IIf(mNilStatPrint = True, rsLnDefNillPrint, rsLnDef))
                     If mDtlRep = True Then objLn.m_Report.Subreports("rptLoanTrn").Database.Tables(0).SetDataSource(rsTLnTrn)
 
-                    If mDtlRep = True Then objLn.m_Report.Subreports("rptSecurityDepositLoan").Database.Tables(0).SetDataSource(rsLoan)
+                    objLn.m_Report.Subreports("rptSecurityDepositLoan").Database.Tables(0).SetDataSource(rsLoan)
 
-                    If mDtlRep = True Then objLn.m_Report.Subreports("rptGoldLoanStockListing3").Database.Tables(0).SetDataSource(rsGoldLoan)
+                    objLn.m_Report.Subreports("rptGoldLoanStockListing3").Database.Tables(0).SetDataSource(rsGoldLoan)
 
                     DirectCast(objLn.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Loan Statement As On Date : " & mWorkingDate.ToString("dd/MM/yyyy")
 
