@@ -149,14 +149,14 @@ Partial Public Class dDCBTdStatement
 
             ' Deposits are stored negated, so a deposit of 500 reaches the report as -500 in the
             ' Deposit column while withdrawals stay positive.
-            sSql = "select acno,Trndate,Particulars,-deposit as Deposit into statDepo from stat where Deposit>0 "
+            sSql = "select acno,Trndate,Particulars,-deposit as Deposit into statDepo from " & sCommonTbl & " where Deposit>0 "
             If DBType = DataBaseTypeEnum.OLEDB Then 'oledb
                 ExecuteQuery(sSql, True, 180)
             Else
                 ExecuteQuery(sSql, False, 180)
             End If
 
-            sSql = "select acno,Trndate,Particulars,Withdrawal into statWith from stat where Withdrawal>0 "
+            sSql = "select acno,Trndate,Particulars,Withdrawal into statWith from " & sCommonTbl & " where Withdrawal>0 "
             If DBType = DataBaseTypeEnum.OLEDB Then 'oledb
                 ExecuteQuery(sSql, True, 180)
             Else
