@@ -133,7 +133,7 @@ Public Class dDDPOBranchStock
             pSQLString = dbHelper.GetSelectQuery(TableName) & " Where BranchCode=" & pBranchId & " And UPPER(Series)='" & pSeries.Trim.ToUpper.Replace("'", "''") & "' And " & pInstrNo & " Between StartingNo And EndingNo And SeriesOver=0 And ReceivedAuthorised=1 And " & GetIsNullForSQL() & "(Status,0)<>9 And DDPOInd=" & pDDPOInd
             pDT = OpenDataTable(pSQLString, pDT, TableName, True)
 
-            If pDT.Rows.Count <= 0 Then
+            If pDT.Rows.Count > 0 Then
                 Return True
             Else
                 pDT = Nothing
