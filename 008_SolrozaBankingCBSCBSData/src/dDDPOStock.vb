@@ -81,9 +81,9 @@ Public Class dDDPOStock
         Dim pDT As New DataTable
         Dim pSQLString As String
         Try
-            ' An entry is a duplicate when an existing range of the same series and type contains
-            ' pStartNo. Rows with status 9 are skipped.
-            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And " & pStartNo & " Between StartingNo And EndingNo And DDPOInd=" & pDDPOInd & " and isnull(status,0) <> 9 "
+            ' An entry is a duplicate when an existing range of the same series and type overlaps
+            ' pStartNo to pEndNo. Rows with status 9 are skipped.
+            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And StartingNo <= " & pEndNo & " And EndingNo >= " & pStartNo & " And DDPOInd=" & pDDPOInd & " and isnull(status,0) <> 9 "
             pDT = OpenDataTable(pSQLString, pDT, TableName, True)
             If pDT.Rows.Count > 0 Then
                 Return True
