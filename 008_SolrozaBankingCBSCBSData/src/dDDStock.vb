@@ -49,7 +49,7 @@ Public Class dDDStock
             Dim Qry As String = "select count(*) from ddstock"
             dt = OpenDataTable(Qry, dt, TableName, True)
 
-            If dt.Rows.Count <> 0 Then
+            If dt.Rows.Count <> 0 AndAlso CInt(dt.Rows(0)(0)) = 0 Then
                 IsDDStockEmpty = True
                 Exit Function
             End If
@@ -89,7 +89,7 @@ Public Class dDDStock
             oDestConnection = cnOpenSP
 
             ' Set up the bulk copy object. 
-            Dim bulkCopy As New SqlBulkCopy(oDestConnection)
+            Using bulkCopy As New SqlBulkCopy(oDestConnection)
 
             bulkCopy.DestinationTableName = "Dailytransactions"
             ' Once any mapping is added, only the mapped columns are copied. Every source column
@@ -133,6 +133,7 @@ Public Class dDDStock
             ' Write from the source to the destination. 
             bulkCopy.WriteToServer(reader)
             Return True
+            End Using
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GenerateVoucherForDepositInterest", gModuleName, True)
