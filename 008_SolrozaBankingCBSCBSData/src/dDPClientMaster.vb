@@ -72,7 +72,7 @@ Public Class dDPClientMaster
                 ' Only the first matching row is used. The result is DPID, ClientID, ClientName,
                 ' jointname1 and jointname2 joined by tabs, and no matching row gives an empty
                 ' string.
-                Return IIf(IsDBNull(rs.Rows(0)("dpid")), "", rs.Rows(0)("dpid")) & vbTab & IIf(IsDBNull(rs.Rows(0)("dpid")), "", rs.Rows(0)("ClientId")) & vbTab _
+                Return IIf(IsDBNull(rs.Rows(0)("dpid")), "", rs.Rows(0)("dpid")) & vbTab & IIf(IsDBNull(rs.Rows(0)("ClientId")), "", rs.Rows(0)("ClientId")) & vbTab _
                 & IIf(IsDBNull(rs.Rows(0)("ClientName")), "", rs.Rows(0)("ClientName")) & vbTab _
                 & IIf(IsDBNull(rs.Rows(0)("jointname1")), "", rs.Rows(0)("jointname1")) & vbTab _
                 & IIf(IsDBNull(rs.Rows(0)("jointname2")), "", rs.Rows(0)("jointname2"))
