@@ -64,7 +64,7 @@ Public Class dDailyAgent
         Dim dt As New DataTable
         Try
             strSelect = " Code,AgentName,AccountCode,CollectionAccount,EntryDate,LastCreditDate,Operator  ,AllowDebit "
-            strSQL = " Select " & strSelect & " from dailyagent where Indicator <> 9 "
+            strSQL = " Select " & strSelect & " from dailyagent where (Indicator is null or Indicator <> 9) "
             ' A branch code of 9999 means every branch, so no branch filter is added.
             If pBranchCode <> 9999 Then
                 strSQL &= " and BranchCode = " & pBranchCode
@@ -284,7 +284,7 @@ Public Class dDailyAgent
                 strCustCodeName = "  Code, Cast(Code as varchar(15)) + ' - ' + AgentName as AgentName,AccountCode,CollectionAccount,EntryDate,LastCreditDate,Operator ,AllowDebit  "
             End If
 
-            strSql = " Select " & strCustCodeName & " from dailyagent  where BranchCode = " & pBranchCode & " and Indicator <> 9 "
+            strSql = " Select " & strCustCodeName & " from dailyagent  where BranchCode = " & pBranchCode & " and (Indicator is null or Indicator <> 9) "
 
             If pGetCondition = Enums.EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
                 strSql &= " And (Indicator is null or indicator = 0)"
