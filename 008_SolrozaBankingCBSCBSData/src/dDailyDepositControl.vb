@@ -161,6 +161,7 @@ Public Class dDailyDepositControl
             Finally
             End Try
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
