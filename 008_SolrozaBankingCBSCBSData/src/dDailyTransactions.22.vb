@@ -274,6 +274,9 @@ Partial Public Class dDailytransactions
                     return_value = cmdDailyTransSP.Parameters("@poutReturnInd").Value
                 End With
             End If
+            If return_value <> 0 Then
+                Throw New Exception(sErrMsg)
+            End If
             ' This line is reached only when the chosen branch ran without throwing, so dlyAuto is
             ' never set from a failed call.
             pobjDB.dlyAuto = pAuto
