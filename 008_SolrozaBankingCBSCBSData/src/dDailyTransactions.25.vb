@@ -404,6 +404,7 @@ Partial Public Class dDailytransactions
             str332CmdUpdate = "update lockeraccount set appropriationamount=isnull(appropriationamount,0) + " & pApproAmount &
                                     ", appropriationdate='" & GetDateStringForSQL(CDate(pApproDate), False) & "' where acno=" & pAcno
             ExecuteQuery(str332CmdUpdate, True, 180)
+            UpdateLockerApproDetails = True
         Catch Ex As Exception
 
             Throw LANVOVEXError(Ex, "UpdateLockerApproDetails", g_modName, True)
