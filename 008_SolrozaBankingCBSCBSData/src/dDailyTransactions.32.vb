@@ -707,8 +707,8 @@ GoAheadVouchers:
                     .dlyVoucherTakenFrom = intVoucherTakenFrom
                     .dlyValueDate = CDate(ValueDate)
                     ' dlyParticulars holds sNarration here, so e.g. "ATM CHG" and customer 1001
-                    ' give "ATM CHG-1001 Test ".
-                    .dlyParticulars = .dlyParticulars & "-" & dblCustAcno.ToString & " Test "
+                    ' give "ATM CHG-1001".
+                    .dlyParticulars = .dlyParticulars & "-" & dblCustAcno.ToString
                     .dlySystemGenerated = 1
                     .dlyTrnAmount = decAmount
                     .dlyCurrencyAmt = decAmount
