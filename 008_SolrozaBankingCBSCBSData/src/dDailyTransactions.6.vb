@@ -77,6 +77,7 @@ Partial Public Class dDailytransactions
                 lgRtnTotReturnChqs = CInt(Rs.Rows(0)(0))
                 cRtnTotReturnAmt = CDec(IIf(IsDBNull(Rs.Rows(0)(1)), 0, Rs.Rows(0)(1)))
             End If
+            Return True
 
         Catch ex As Exception
             ' Errors are rethrown through LANVOVEXError with the method and module name. Every
@@ -103,7 +104,7 @@ Partial Public Class dDailytransactions
             If vStTrnDate < vWorkingdate Then
                 isTdLimitLessThanToday = True
             End If
-            If vEdTrnDate = vWorkingdate Then
+            If vEdTrnDate >= vWorkingdate Then
                 isTdLimitEqualToday = True
             End If
 
@@ -119,7 +120,7 @@ Partial Public Class dDailytransactions
 
             ' The daily query only covers the working date. When the range starts before it,
             ' monthly rows are added; the two parts are joined by UNION only if the range also
-            ' ends on the working date. Otherwise the daily part is dropped. Example: working
+            ' ends on or after the working date. Otherwise the daily part is dropped. Example: working
             ' date 10th, range 1st–10th gives daily (10th) UNION monthly (1st–10th); range
             ' 1st–5th gives monthly only.
             If isTdLimitLessThanToday = True Then
@@ -233,7 +234,7 @@ Partial Public Class dDailytransactions
                 strSql = " Select MAX(trndate) from monthlytrnview " & _
                 " where Trndate < '" & GetDateStringForSQL(pInstBeforeDate, False) & "'" & _
                 " and acno = " & pAcno & " and DepositNumber = " & pDepositNo & _
-                "  and BranchCode=" & Left(pAcno, 4) & " and  Auto>0  and Status=0 and Authorised=1" & _
+                "  and BranchCode=" & gBranchCode(pAcno) & " and  Auto>0  and Status=0 and Authorised=1" & _
                 " and CrDr < 4 and (VoucherType = " & VoucherTypesEnum.Installment & " or VoucherType = " & _
                 VoucherTypesEnum.DepositPayment & ")" & " "
             End If
