@@ -212,6 +212,11 @@ Partial Public Class dDailytransactions
                     ' With no account-level row, the account-type default applies, and the
                     ' customer's language is copied into it for template selection.
                     drAcTypeAlertCount = AcTypeTd.Select("AcType=" & gAccountType(dt.Rows(counter1)("AcNo")) & " and CurrencyCode='" & dt.Rows(counter1)("CurrencyCode") & "' and AlertCode=" & numberofAlerts)
+                    If drAcTypeAlertCount.Length > 0 Then
+                        Dim AcTypeRowCopy As DataTable = AcTypeTd.Clone()
+                        AcTypeRowCopy.ImportRow(drAcTypeAlertCount(0))
+                        drAcTypeAlertCount = {AcTypeRowCopy.Rows(0)}
+                    End If
                     If PrimaryTdAlertDT.Rows.Count > 0 And drAcTypeAlertCount.Length > 0 Then
                         drAcTypeAlertCount(0)("LangCode") = PrimaryTdAlertDT.Rows(0)("LangCode")
                     End If
