@@ -188,7 +188,7 @@ Partial Public Class dDailytransactions
                     If iAuto <= 0 Then
                         If pIsForReject = False Then
                             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                                SqlQuery = "update payordertransactions p set p.status=" & 1 & ",p.Operator=" & oDataRow("Operator") & ",p.paymentdate='" & CType(oDataRow("TrnDate"), Date).ToString(SQLDATEFORMAT(False), usCulture) & "'" & _
+                                SqlQuery = "update payordertransactions p set p.status=" & 1 & ",p.paidoperator=" & oDataRow("Operator") & ",p.paymentdate='" & CType(oDataRow("TrnDate"), Date).ToString(SQLDATEFORMAT(False), usCulture) & "'" & _
                                 " where p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (p.status = 0 or p.status is null and  " & _
                                 " p.TrnDate in (select t.trndate as issuedate from trnremitdetails t where   t.subtrcode='BC' and t.instrumentnumber=" & oDataRow("InstrumentNumber") & " and t.BranchCode = " & oDataRow("BranchCode") & " and t.AcNo = " & oDataRow("Acno") & " and t.PrintStatus = 1 and (t.instrumentstatus is null or " & GetIsNullForSQL() & "(t.instrumentstatus,0)=0)  )" & _
                                " )"
@@ -196,20 +196,20 @@ Partial Public Class dDailytransactions
                                 ' SQL Server joins the issue dates as a derived table in an
                                 ' UPDATE alias FROM, while the Oracle branch uses an IN
                                 ' subquery.
-                                SqlQuery = "update p set p.status=" & 1 & ",p.Operator=" & oDataRow("Operator") & ",p.paymentdate='" & CType(oDataRow("TrnDate"), Date).ToString(SQLDATEFORMAT(False), usCulture) & "' " & _
+                                SqlQuery = "update p set p.status=" & 1 & ",p.paidoperator=" & oDataRow("Operator") & ",p.paymentdate='" & CType(oDataRow("TrnDate"), Date).ToString(SQLDATEFORMAT(False), usCulture) & "' " & _
                                  " from payordertransactions p,  (select t.trndate as issuedate from trnremitdetails t where   t.subtrcode='BC' and t.instrumentnumber=" & oDataRow("InstrumentNumber") & " and t.BranchCode = " & oDataRow("BranchCode") & " and t.AcNo = " & oDataRow("Acno") & " and t.PrintStatus = 1 and (t.instrumentstatus is null or " & GetIsNullForSQL() & "(t.instrumentstatus,0)=0)  )r " & _
                                 " Where   p.TrnDate = r.IssueDate And p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (" & GetIsNullForSQL() & "(p.status,0)=0 or p.status is null)"
                             End If
                             ExecuteQuery(SqlQuery, True, 180)
                         Else
                             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                                SqlQuery = "update payordertransactions p set p.status=0,p.paidoperator = 0, p.paymentdate = null ,p.PaidSupervisor = 0  where p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (p.status = 0 or p.status is null and  " & _
+                                SqlQuery = "update payordertransactions p set p.status=0,p.paidoperator = 0, p.paymentdate = null ,p.PaidSupervisor = 0  where p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (p.status = 1 and  " & _
                                 " p.TrnDate in (select t.trndate as issuedate from trnremitdetails t where   t.subtrcode='BC' and t.instrumentnumber=" & oDataRow("InstrumentNumber") & " and t.BranchCode = " & oDataRow("BranchCode") & " and t.AcNo = " & oDataRow("Acno") & " and t.PrintStatus = 1 and (t.instrumentstatus is null or " & GetIsNullForSQL() & "(t.instrumentstatus,0)=0)  )" & _
                                " )"
                             Else
                                 SqlQuery = "update p set p.status=0,p.paidoperator = 0, p.paymentdate = null ,p.PaidSupervisor = 0" & _
                                  " from payordertransactions p,  (select t.trndate as issuedate from trnremitdetails t where   t.subtrcode='BC' and t.instrumentnumber=" & oDataRow("InstrumentNumber") & " and t.BranchCode = " & oDataRow("BranchCode") & " and t.AcNo = " & oDataRow("Acno") & " and t.PrintStatus = 1 and (t.instrumentstatus is null or " & GetIsNullForSQL() & "(t.instrumentstatus,0)=0)  )r " & _
-                                " Where   p.TrnDate = r.IssueDate And p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (" & GetIsNullForSQL() & "(p.status,0)=0 or p.status is null)"
+                                " Where   p.TrnDate = r.IssueDate And p.AcNo = " & oDataRow("Acno") & " and p.BranchCode = " & oDataRow("BranchCode") & " and p.instrumentnumber=" & oDataRow("InstrumentNumber") & " and (" & GetIsNullForSQL() & "(p.status,0)=1)"
                             End If
                             ExecuteQuery(SqlQuery, True, 180)
                         End If
