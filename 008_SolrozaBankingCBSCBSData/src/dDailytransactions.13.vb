@@ -214,7 +214,9 @@ Partial Public Class dDailytransactions
 
             End If
 
-            ExecuteQuery(selquery)
+            If selquery <> "" Then
+                ExecuteQuery(selquery)
+            End If
             Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdatePPFDetails", g_modName)
@@ -233,7 +235,7 @@ Partial Public Class dDailytransactions
                 ElseIf DBType = DataBaseTypeEnum.Oracle Then
                     selQuery = "Select Acno,Nvl(Sum(Amount),0) From DailyTransactions " & _
                          " Where ScrollId=" & pScrollId & " And BranchCode=" & pBranchId & " And TrnDate='" & pTrnDate.ToString(SQLDATEFORMAT, usCulture) & "' " & _
-                         " And IsNull(Status,0)=0 And Authorised=0 " & _
+                         " And Nvl(Status,0)=0 And Authorised=0 " & _
                          " Group By Acno Order By Acno"
                 End If
 
@@ -242,7 +244,7 @@ Partial Public Class dDailytransactions
                 ' The account list is rebuilt from parsed numbers before it goes into the IN
                 ' clause. An invalid list raises an error here, and that error is wrapped like any
                 ' other.
-                selQuery = "Select Auto,Acno,Amount From DailyTransactions Where ScrollId=" & pScrollId & " And BranchCode=" & pBranchId & " And TrnDate='" & pTrnDate.ToString(SQLDATEFORMAT, usCulture) & "' And Acno In (" & BuildNumericInList(pAcnoList) & ") And IsNull(Status,0)=0 And Authorised=0 Order By Auto"
+                selQuery = "Select Auto,Acno,Amount From DailyTransactions Where ScrollId=" & pScrollId & " And BranchCode=" & pBranchId & " And TrnDate='" & pTrnDate.ToString(SQLDATEFORMAT, usCulture) & "' And Acno In (" & BuildNumericInList(pAcnoList) & ") And " & GetIsNullForSQL() & "(Status,0)=0 And Authorised=0 Order By Auto"
             End If
             dltList = OpenDataTable(selQuery, TableName)
             Return dltList
