@@ -193,6 +193,7 @@ Partial Public Class dDailytransactions
                                     & " and lockertype='" & Replace(pLockerType, "'", "''") & "' and lockernumber=" & pLockerNo _
                                     & " and status in(" & pLockerStatus & ",6,7)"
             ExecuteQuery(sSql, True, 180)
+            Return True
 
         Catch err As Exception
             Throw LANVOVEXError(err, "UpdateLockerDetails", g_modName, True)
@@ -386,7 +387,9 @@ Partial Public Class dDailytransactions
         rds = New DataTable
         Try
             ' A null status counts as 0 here.
-            sSql = "select count(*) from dailytransactions where " & GetIsNullForSQL() & "(status,0)=0 and authorised=1 and vouchertype=" & VoucherTypesEnum.TellerGL
+            sSql = "select count(*) from dailytransactions where branchcode=" & pBranchId _
+                & " and trndate='" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "' and " _
+                & GetIsNullForSQL() & "(status,0)=0 and authorised=1 and vouchertype=" & VoucherTypesEnum.TellerGL
             rds = OpenDataTable(sSql, TableName, True)
             If rds.Rows.Count > 0 Then
                 If Not rds.Rows(0)(0).ToString Then
