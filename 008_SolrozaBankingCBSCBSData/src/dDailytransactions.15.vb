@@ -104,6 +104,7 @@ Partial Public Class dDailytransactions
 
         Try
 
+            If ptoTrnDate = Nothing Then ptoTrnDate = pTrnDate
             If IsDate(pTrnDate) = True And IsDate(ptoTrnDate) = True Then
                 strDateCondn = " and d.trndate >='" & pTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & _
                                "' and   d.trndate <='" & ptoTrnDate.ToString(SQLDATEFORMAT(False), usCulture) & "'"
@@ -148,9 +149,9 @@ Partial Public Class dDailytransactions
             If pAutoNo > 0 And pBatchNumber = 0 Then
                 ' Given an auto number and no batch, every entry sharing that entry's batch is
                 ' returned.
-                strAutoNo = "and d.tdbatchnumber in (select tdbatchnumber from " & strTable & " where auto=" & pAutoNo & ")"
-            Else
-                strAutoNo = " and d.auto=" & pAutoNo
+                strAutoNo = strAutoNo & " and d.tdbatchnumber in (select tdbatchnumber from " & strTable & " where auto=" & pAutoNo & ")"
+            ElseIf pAutoNo > 0 Then
+                strAutoNo = strAutoNo & " and d.auto=" & pAutoNo
             End If
 
             ' Only authorised rows with status null or 0 and type below 26 or null are listed.
@@ -269,6 +270,7 @@ Partial Public Class dDailytransactions
                      " and auto=" & pAutoNo & " and acno=" & pOrgAcno
 
             ExecuteQuery(strSQL, True, 180)
+            UpdateAcnoForInterBrTrans = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateAcnoForInterBrTrans", g_modName, True)
@@ -319,7 +321,7 @@ Partial Public Class dDailytransactions
                                   "a.currencycode,g.operatedbybranchcode as acoperatingbr " & _
                                   " from dailytransactions d,accounts a,glpl g " & _
                                   " Where d.acno=g.acno and a.acno=g.acno and substr(d.acno,1,4) = 9999 " & _
-                                  " and (g.operatedbybranchcode is not null or g.operatedbybranchcode > 0) " & _
+                                  " and (g.operatedbybranchcode is not null and g.operatedbybranchcode > 0) " & _
                                   " and d.branchcode<>g.operatedbybranchcode and g.interbranchallowed=1 " & _
                                   " and d.branchcode=" & pBranchCode & " and d.scrollid=" & pBatchId & " and d.acno=a.acno " & _
                                   " and d.crdr in (3,6) and d.status = 0 and d.authorised = 0 and d.type < 26 and nvl(d.fritransindicator,0) < 2 order by crdr"
@@ -349,7 +351,7 @@ Partial Public Class dDailytransactions
                                   "g.operatedbybranchcode as acoperatingbr " & _
                                   " from dailytransactions d,accounts a,glpl g " & _
                                   " Where d.acno=g.acno and a.acno=g.acno and left(d.AcNo, 4) = 9999 " & _
-                                  " and (g.operatedbybranchcode is not null or g.operatedbybranchcode > 0) " & _
+                                  " and (g.operatedbybranchcode is not null and g.operatedbybranchcode > 0) " & _
                                   " and d.branchcode<>g.operatedbybranchcode and g.interbranchallowed=1 " & _
                                   " and d.branchcode=" & pBranchCode & " and d.scrollid=" & pBatchId & " and d.acno=a.acno " & _
                                   " and d.crdr in (3,6) and d.status = 0 and d.authorised = 0 and d.type < 26 and " & GetIsNullForSQL() & "(d.fritransindicator,0) < 2 order by d.crdr"
