@@ -108,9 +108,9 @@ Partial Public Class dDailytransactions
                 ' or 6 from vouchertakenfrom 13 when they cross branches or the currency differs
                 ' from the account's, and only while no supervisor is set.
                 strSQL = "select d.branchcode,d.auto as recno, case when d.fundstrf=1 then (select dr.acno from dailytransactions dr where dr.TDBatchNumber = d.TDBatchNumber" & _
-                      " And dr.transactioncode = " & pBranchId & " and d.authorised=1 and nvl(d.status,0)=0 and dr.crdr = case when d.crdr=1 then 3 else 6 end AND rownum<2)" & _
+                      " And dr.transactioncode = " & pBranchId & " and dr.authorised=1 and nvl(dr.status,0)=0 and dr.crdr = case when d.crdr=1 then 3 else 6 end AND rownum<2)" & _
                       " else d.acno end as acno , case when d.fundstrf=1 then (select  a1.name from dailytransactions dr,accounts a1 where dr.Acno = a1.Acno" & _
-                      " and d.authorised=1 and nvl(d.status,0)=0 And dr.transactioncode = " & pBranchId & " and dr.TDBatchNumber = d.TDBatchNumber and dr.crdr = case when d.crdr=1 then 3 else 6 end AND rownum < 2) " & _
+                      " and dr.authorised=1 and nvl(dr.status,0)=0 And dr.transactioncode = " & pBranchId & " and dr.TDBatchNumber = d.TDBatchNumber and dr.crdr = case when d.crdr=1 then 3 else 6 end AND rownum < 2) " & _
                       "else a.name end as acname, (select name from transactiontype where code=d.type) trntype," & _
                       " d.chequenumber,d.depositnumber,d.amount," & _
                       "case when d.crdr  < 4 then 'Credit' when d.crdr > 3 then 'Debit' end as CRDRDesc,d.crdr, u.alphacode as opr, d.entrynode," & _
@@ -129,9 +129,9 @@ Partial Public Class dDailytransactions
                 ' Keep the two in step.
                 strSQL = "select d.branchcode,d.auto as recno," & _
                     " case when d.fundstrf=1 then (select top 1 dr.acno from dailytransactions dr where dr.TDBatchNumber = d.TDBatchNumber" & _
-                    " And dr.transactioncode = " & pBranchId & " and d.authorised=1 and IsNull(d.status,0)=0 and dr.crdr = case when d.crdr=1 then 3 else 6 end)" & _
+                    " And dr.transactioncode = " & pBranchId & " and dr.authorised=1 and IsNull(dr.status,0)=0 and dr.crdr = case when d.crdr=1 then 3 else 6 end)" & _
                     " else d.acno end as acno , case when d.fundstrf=1 then (select top 1 a1.name from dailytransactions dr,accounts a1 where dr.Acno = a1.Acno" & _
-                    " and d.authorised=1 and IsNull(d.status,0)=0 And dr.transactioncode = " & pBranchId & " and dr.TDBatchNumber = d.TDBatchNumber and dr.crdr = case when d.crdr=1 then 3 else 6 end) " & _
+                    " and dr.authorised=1 and IsNull(dr.status,0)=0 And dr.transactioncode = " & pBranchId & " and dr.TDBatchNumber = d.TDBatchNumber and dr.crdr = case when d.crdr=1 then 3 else 6 end) " & _
                     "else a.name end as acname, trntype=(select name from transactiontype where code=d.type)," & _
                     " d.chequenumber,d.depositnumber,d.amount," & _
                     "case when d.crdr  < 4 then 'Credit' when d.crdr > 3 then 'Debit' end as CRDRDesc,d.crdr, u.alphacode as opr, d.entrynode," & _
