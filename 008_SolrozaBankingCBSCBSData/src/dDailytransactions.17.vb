@@ -60,7 +60,7 @@ Partial Public Class dDailytransactions : Inherits DataCommon
                 ' This branch returns one row per account and transaction date, for base types 4
                 ' and 5 only. Credits of type above 26 on the same day are subtracted from the
                 ' day's credits. Only positive results are kept.
-                strSql = "select B.acno,a.name,a.basetype,a.currencycode,B.AMOUNT AS cramt from  " _
+                strSql = "select B.acno,a.name,a.basetype,a.currencycode,SUM(B.AMOUNT) AS cramt from  " _
                         & " (select m.acno,m.trndate," _
                         & "SUM(m.amount) - isnull((select isnull(SUM(amount),0) as amount  from dailytransactions a where a.TrnDate = m.trndate and a.acno=m.acno and a.Authorised=1  " _
                         & " and a.Status=0 and a.Type >26 and a.CrDr < 4  group by a.Acno,a.TrnDate ),0) as amount  " _
@@ -81,11 +81,13 @@ Partial Public Class dDailytransactions : Inherits DataCommon
                          & "  and t.acno not  in(select acno from interestmaster  where lastdtrec = '" & GetDateStringForSQL(pTrnDate) & "') " _
                             & "group by c.acno,T.CREDITDATE " _
                             & ") B, accounts a,accountmaster am " _
-                        & " where B.amount >0 AND   B.Acno = a.Acno And a.Acno = am.Acno And IsNull(a.Status,0) <> 9  "
+                        & " where B.Acno = a.Acno And a.Acno = am.Acno And IsNull(a.Status,0) <> 9  "
                 If IsNPALive Then
                     strSql &= " and am.npacode>0  "
                 End If
                 strSql &= "and a.basetype in(4,5)" _
+                        & " group by B.acno,B.TrnDate,a.name,a.basetype,a.currencycode " _
+                        & " having SUM(B.AMOUNT) >0 " _
                         & " order by b.Acno," _
                         & "b.TrnDate "
 
