@@ -66,7 +66,7 @@ Partial Public Class dDailytransactions
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' The left joins keep unmarked transactions, which show suspcode 0 and no marking
                 ' operator.
-                sSql = "select d.auto,d.acno,a.name,t.name as trntype,d.particulars,case when d.crdr<3 then 'Cr' else 'Dr' end crdr," & _
+                sSql = "select d.auto,d.acno,a.name,t.name as trntype,d.particulars,case when d.crdr<4 then 'Cr' else 'Dr' end crdr," & _
                         "  d.amount,d.currencycode,nvl(ts.suspiciouscode,0) as suspcode,u.alphacode" & _
                        " from " & monTabName & " d left outer join trnsuspiciousdetails ts " & _
                        " on d.trndate=ts.trndate and d.branchcode=ts.branchcode and d.auto=ts.auto" & _
@@ -77,7 +77,7 @@ Partial Public Class dDailytransactions
                        " and d.acno=a.acno  and d.type=t.code and nvl(d.status,0)=0" & _
                        " and d.authorised=1 order by d.auto"
             Else
-                sSql = "select d.auto,d.acno,a.name,t.name as trntype,d.particulars,crdr=case when d.crdr<3 then 'Cr' else 'Dr' end," & _
+                sSql = "select d.auto,d.acno,a.name,t.name as trntype,d.particulars,crdr=case when d.crdr<4 then 'Cr' else 'Dr' end," & _
                        "  d.amount,d.currencycode,isnull(ts.suspiciouscode,0) as suspcode,u.alphacode" & _
                        " from " & monTabName & " d left outer join trnsuspiciousdetails ts " & _
                        " on d.trndate=ts.trndate and d.branchcode=ts.branchcode and d.auto=ts.auto" & _
