@@ -97,6 +97,12 @@ Try
         ' and ACSS updates never run on this path.
         If Val(rsDep.Rows(0).Item("offlinemode").ToString()) = 1 Then
 
+            If pobjDB.dlyVoucherTakenFrom = ModuleTypesEnum.ATM_Withdrawal And pobjDB.ATMAccountNumber = 0 And (pobjDB.CrDr = 1 Or pobjDB.CrDr = 4) Then
+                pobjDB.ErrorStr = "ATM Account not set"
+                Proc_InsertTrans_SP = False
+                Exit Function
+            End If
+
             If pobjDB.dlyTDBatchNo = 0 Then
                 Dim objRunningNumbers As dRunningNumbers
                 objRunningNumbers = New dRunningNumbers
@@ -239,6 +245,10 @@ Try
                 End If
                 'insert for ATM accownt
             End If
+
+            pobjDB.dlyAuto = TransactionAuto
+            pobjDB.dlyScrollID = ScrollId
+            pobjDB.dlyTDBatchNo = BatchId
 
                 ' The commit happens before the alert jump. cnCB is closed by the alert section
                 ' and by Finally.
