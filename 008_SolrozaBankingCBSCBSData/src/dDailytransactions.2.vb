@@ -117,10 +117,10 @@ Partial Public Class dDailytransactions
                         "select d.acno as acno,d.trndate as tdate,NVL((select name from transactiontype where code=d.type),'') trntype,d.particulars, " & _
                         "d.chequenumber,d.depositnumber,d.crdr,d.amount,d.auto as recno,d.branchcode,a.name,a.customernumber as custno, " & _
                         "a.openingbalance as opbal,NVL(NVL((select NVL(clearbalance,0) from accountmaster where acno=a.acno),(select NVL(clearbalance,0) from glpl where acno=a.acno)),0) clbal, " & _
-                        "case when crdr<4 then amount else 0 end credit,case when crdr>3 then amount else 0 end debit,isnull(a.openingbalance,0) balance,a.basetype as basetype, " & _
-                        "a.currencycode,at.alphacode,at.code as atype,c.Emailid,d.ValueDate,br.alphacode as bralpha  from dailytransactions d,accounts a left outer join Customer c on a.customernumber=c.code  ,accounttype at,branchmaster br" & _
+                        "case when crdr<4 then amount else 0 end credit,case when crdr>3 then amount else 0 end debit,NVL(a.openingbalance,0) balance,a.basetype as basetype, " & _
+                        "a.currencycode,at.alphacode,at.code as atype,c.Emailid,d.ValueDate,br.alphacode as bralpha,d.type  from dailytransactions d,accounts a left outer join Customer c on a.customernumber=c.code  ,accounttype at,branchmaster br" & _
                         " where d.branchcode=br.code and a.actype=at.code and a.currencycode=at.currencycode and" & _
-                        " d.acno=a.acno and d.authorised=1 and IsNull(d.status,0)=0 and (d.type<27 or d.type is null) and d.acno between " + CStr(pFromAc) + " and " + CStr(pToAc)
+                        " d.acno=a.acno and d.authorised=1 and NVL(d.status,0)=0 and (d.type<27 or d.type is null) and d.acno between " + CStr(pFromAc) + " and " + CStr(pToAc)
                     'When for a whole year and the monthly transaction is used instead of transactionmaster then clbal 930
                     'that is why replaced ClBal= clearbalance for oracle
                 Else
