@@ -247,13 +247,13 @@ Partial Public Class dDailytransactions
 
             If (pds IsNot Nothing AndAlso pds.Rows.Count > 0 AndAlso Not pds.Rows(0).IsNull("CellNo") AndAlso _
                     pds.Rows(0)("CellNo").ToString() <> "") Then
-            ElseIf (pds IsNot Nothing AndAlso pds.Rows.Count > 0 AndAlso Emailid.Length > 0) And Emailid <> "@" Then
+            ElseIf (pds IsNot Nothing AndAlso Emailid.Length > 0) And Emailid <> "@" Then
 
             Else
                 Return False
             End If
 
-            plngProviderID = Val(pds.Rows(0)("ProviderId") & "")
+            If pds.Rows.Count > 0 Then plngProviderID = Val(pds.Rows(0)("ProviderId") & "")
 
             If pCrDr < 4 Then
                 lstrAlertMsg = "Credited  "
