@@ -225,7 +225,7 @@ Partial Public Class dDailytransactions
             ElseIf pVchType = VoucherTypesEnum.JVRecurringInstalReceived Then
                 tmpAlertMsgString.Append("Installment Received " & aCurrencycode & " " & pAmount.ToString("0.00") & " " & "A/c No. " & pAcno & " Dep No. " & pDepNo & " " & IIf(pChqNo > 0 And pCrDr > 3, " Chq No. " & pChqNo & " ", " ") & "On " & Now.ToString("dd.MM.yy") & "(" & Now().ToString("HH:mm:ss") & ") " & "Balance " & aCurrencycode & " " & aClearBalance.ToString("0.00"))
             ElseIf pVchType = VoucherTypesEnum.JVDepositeInt Then
-                tmpAlertMsgString.Append("Interest Payment " & aCurrencycode & " " & (pAmount.ToString("0.00")) & " " & "A/c No. " & pAcno & " Dep No. " & pDepNo & " " & IIf(pChqNo > 0 And pCrDr > 3, " Chq No. " & pChqNo & " ", " ") & "On " & Now.ToString("dd.MM.yy") & "(" & Now().ToString("HH:mm:ss") & ") " & "Balance " & aCurrencycode & " " & pAmount.ToString("0.00"))
+                tmpAlertMsgString.Append("Interest Payment " & aCurrencycode & " " & (pAmount.ToString("0.00")) & " " & "A/c No. " & pAcno & " Dep No. " & pDepNo & " " & IIf(pChqNo > 0 And pCrDr > 3, " Chq No. " & pChqNo & " ", " ") & "On " & Now.ToString("dd.MM.yy") & "(" & Now().ToString("HH:mm:ss") & ") " & "Balance " & aCurrencycode & " " & aClearBalance.ToString("0.00"))
             ElseIf pVchType = VoucherTypesEnum.FTDailyDepositOpen Or pVchType = VoucherTypesEnum.JVFTBankToDeposit Then
                 tmpAlertMsgString.Append("New Deposit Created " & aCurrencycode & " " & pAmount.ToString("0.00") & " " & "A/c No. " & pAcno & " Dep No. " & pDepNo & " " & IIf(pChqNo > 0 And pCrDr > 3, " Chq No. " & pChqNo & " ", " ") & "On " & Now.ToString("dd.MM.yy") & "(" & Now().ToString("HH:mm:ss") & ") ")
             Else
