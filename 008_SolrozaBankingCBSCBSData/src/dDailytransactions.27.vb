@@ -410,6 +410,7 @@ NoInter:
             dt = OpenDataTable(sqlStr, "", True)
             If dt.Rows.Count > 0 Then
                 If dt.Rows(0).Item(0) = Enums.EnumClass.InterestIndicatorEnums.Credit7Interest And dt.Rows(0).Item(1) = Enums.EnumClass.YesNoEnum.yes Then
+                    dblRecGlAcno = dt.Rows(0).Item("ChargesReceivableAcno")
                     Return True
 
                 Else
