@@ -40,6 +40,7 @@ Partial Public Class dDailytransactions
                 Throw New ArgumentException("Invalid record list.", "iRecNo")
             End If
             ExecuteQuery(" Update DailyTransactions Set Supervisor = " & iSupervisor & " Where Auto In (" & iRecNo & ")", True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateValidTransactions", g_modName, True)
         End Try
@@ -52,6 +53,7 @@ Partial Public Class dDailytransactions
                 Throw New ArgumentException("Invalid batch list.", "iRecNo")
             End If
             ExecuteQuery(" Update DailyTransactions Set Supervisor = " & iSupervisor & " Where TDBatchNumber In (" & iRecNo & ")", True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateValidTransactions", g_modName, True)
         End Try
@@ -176,6 +178,7 @@ Partial Public Class dDailytransactions
                                                    " and isnull(paidstatus, 0) = 1 " & _
                                                      " and Acno = " & pAcno & " and DepositNo = " & pDepno & " and chequeno =" & pChequeNo
             RecsEffected = ExecuteQuery(lcommandtxt, True, 180)
+            Return CShort(RecsEffected)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "updateForwardintChqDetailsByDepAcno", g_modName, True)
@@ -206,6 +209,7 @@ Partial Public Class dDailytransactions
                 " and depositnumber  =" & rstForwardIntChq.Rows(0).Item("Depositno")
                 RecsEffected = ExecuteQuery(qry, True, 180)
             End If
+            Return CShort(RecsEffected)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "updateDepositMasterForFwdIntChqByDepAcno", g_modName, True)
         Finally
