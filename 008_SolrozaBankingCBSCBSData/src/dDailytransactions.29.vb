@@ -13,7 +13,7 @@ Partial Public Class dDailytransactions
         ' onto pobjDB. The caller owns the connection and transaction: this method never opens,
         ' commits or rolls back either. Only one of the two command variables is used per call,
         ' chosen by DBType.
-        Dim cmdDailySP As System.Data.Common.DbCommand
+        Dim cmdDailySP As System.Data.Common.DbCommand = Nothing
         Dim cnDailySP As OracleClient.OracleCommand = Nothing
         Dim lngRecordGenID As Long
         Dim p_poutReturnInd As Integer
@@ -292,8 +292,10 @@ Partial Public Class dDailytransactions
             ' LANVOVEXError returns is thrown.
             Throw (LANVOVEXError(Exc, "Proc_InsertOfflineTrans_SP", g_modName, True))
         Finally
-            ' Clearing these variables drops only this method's references. The connection and
+            ' Disposing and clearing these variables releases only this method's commands. The connection and
             ' transaction stay with the caller.
+            If cmdDailySP IsNot Nothing Then cmdDailySP.Dispose()
+            If cnDailySP IsNot Nothing Then cnDailySP.Dispose()
             cmdDailySP = Nothing
             cnDailySP = Nothing
         End Try
