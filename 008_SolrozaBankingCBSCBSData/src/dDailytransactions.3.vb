@@ -259,12 +259,12 @@ SET_TODATE:
                     If eBankNature = EnumClass.BankNatureEnum.SGB Then
                         ScrollTodaysql = ScrollTodaysql & ", nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime "
                     End If
-                    ScrollTodaysql = ScrollTodaysql & "  from " & strScrollTableName & " m,accounts a,transactiontype tp where m.type = tp.code and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strtodayfilter_otherbankparty & ""
+                    ScrollTodaysql = ScrollTodaysql & "  from " & strScrollTableName & " m,accounts a,transactiontype tp where m.type = tp.code(+) and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strtodayfilter_otherbankparty & ""
                     ScrollMonthlysql = "select " & sql3 & ",tp.name as trntype,m.particulars, m.chequenumber,m.depositnumber,m.crdr,m.amount,m.auto as recno,m.branchcode,m.type as ttype,a.basetype," & sql1_ValueDate & ", m.valuedate as TemValueDate, m.trndate as Temtdate , m.scrollid,m.tdbatchnumber,m.Operator,m.entrynode,m.vouchertype,m.vouchertakenfrom,m.currencycode,m.amount as runtimebalance,m.TransactionCode "
                     If eBankNature = EnumClass.BankNatureEnum.SGB Then
                         ScrollMonthlysql = ScrollMonthlysql & ", nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime "
                     End If
-                    ScrollMonthlysql = ScrollMonthlysql & "   from " & strScrollTableName & " m,accounts a,transactiontype tp where m.type = tp.code and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strtodayfilter_otherbankparty & ""
+                    ScrollMonthlysql = ScrollMonthlysql & "   from " & strScrollTableName & " m,accounts a,transactiontype tp where m.type = tp.code(+) and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strtodayfilter_otherbankparty & ""
                 Else
                     ' The name comes from a subquery with isnull, so a row with no matching
                     ' transactiontype keeps an empty name.
@@ -299,12 +299,12 @@ SET_TODATE:
                 If eBankNature = EnumClass.BankNatureEnum.SGB Then
                     strTodaysql = strTodaysql & ",nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime "
                 End If
-                strTodaysql = strTodaysql & " from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strDailyFilter_OtherBankParty & ""
+                strTodaysql = strTodaysql & " from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code(+) and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strDailyFilter_OtherBankParty & ""
                 sql5 = "select " & sql4 & ",tp.name as trntype,d.particulars, d.chequenumber,d.depositnumber,d.crdr,d.amount,d.auto as recno,d.branchcode,d.type as ttype,a.basetype," & sql2_ValueDate & ", d.valuedate as TemValueDate, d.trndate as Temtdate , d.scrollid,d.tdbatchnumber,d.Operator,d.entrynode,d.vouchertype,d.vouchertakenfrom,d.currencycode,d.amount as runtimebalance,d.TransactionCode "
                 If eBankNature = EnumClass.BankNatureEnum.SGB Then
                     sql5 = sql5 & " ,nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime "
                 End If
-                sql5 = sql5 & " from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strDailyFilter_OtherBankParty & ""
+                sql5 = sql5 & " from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code(+) and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strDailyFilter_OtherBankParty & ""
                 strTodaysql = strTodaysql & strTodayFilter
                 sql5 = sql5 & strTodayValueDateFilter
             Else
@@ -390,7 +390,7 @@ SET_TODATE:
                                 strReportingServersql = ScrollTodaysql & " UNION ALL " & ScrollMonthlysql & " Order by m.trndate,recno"
                             End If
                         End If
-                        dtMonthlyTrn = OpenDataTableForReportingServer(strReportingServersql, TableName, True)
+                        dtMonthlyTrn = OpenDataTable(strReportingServersql, TableName, True)
 
                         If strTodaysql <> "" Then
                             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
@@ -418,7 +418,7 @@ SET_TODATE:
                         End If
 
                         ' The reporting-server path reads the scratch table and the daily table
-                        ' through separate connections. When both return rows, Merge puts the
+                        ' through separate queries. When both return rows, Merge puts the
                         ' daily rows after the monthly ones, so the result is two sorted runs
                         ' rather than one ordered list.
                         If IsNothing(dtMonthlyTrn) Then
