@@ -440,6 +440,7 @@ Partial Class dDailytransactions
 
             ''****************** Insert Entries into tranasaction types such as IBPayment types
 
+            If Not IsNothing(objdTrnIBPayments) Then
             objdTrnIBPayments.TrnDate = pobjDB.TrnDate
             ' The payment record is linked to the main voucher and written on the same cn and ctx.
             ' A rollback therefore removes it with the vouchers.
@@ -469,6 +470,7 @@ Partial Class dDailytransactions
                     objdTrnIBPayments.AddCreditCardPayment(cn, ctx)
 
             End Select
+            End If
             ctx.Commit()
             isCommit = False
 
