@@ -1135,6 +1135,7 @@ SkipHOBranch1:
                         .dlyVoucherType = VoucherTypesEnum.NonCash
                         .dlyVoucherTakenFrom = voucherTakenFrom
                         .dlyTrnType = 11
+                        .dlyTrnAmount = curTrnAmount
                         .dlyParticulars = strParticulars
                         If (TrnTypeUI < 4) Then
                             .dlyCrDr = 6
