@@ -113,6 +113,12 @@ Partial Public Class dDailytransactions
                 ' control jumps straight to the alert.
                 If Val(ldtbResult.Rows(0).Item("offlinemode").ToString) = 1 Then
                     ' Branch is in offline mode,so inserting the record in offline tables
+                    ldblAcno = pobjDB.Acno : lint16crdr = pobjDB.dlyCrDr
+                    lint16VoucherType = pobjDB.dlyVoucherType : lint16VoucherTakenFrom = pobjDB.dlyVoucherTakenFrom
+                    lint16TrnType = pobjDB.dlyTrnType
+                    ldblTrnAmount = pobjDB.dlyTrnAmount
+                    lchrTtrnBatchCode = pobjDB.dlyChequeNo
+                    lstrParticulars = pobjDB.dlyParticulars
                     blnSucessfull = GenerateATMOfflineTransactions(pobjDB, ldtDefaultTrnDate)
                     If Not blnSucessfull Then
                         Return False
@@ -694,6 +700,7 @@ skipcontra1:
                         If Not blnSucessfull Then
                             Return False
                         End If
+                        pobjDB.dlyTrnAmount = ldblTrnAmount
                     End If
                     ' Now credit The bank's account
                     pobjDB.CashierAuto = 0
