@@ -301,9 +301,18 @@ Partial Public Class dDailytransactions
             ' Catch, so the exception rethrown below is still the original one.
             If Not cmSP Is Nothing Then
                 Try
+                    objBeginTrnObj.Rollback()
                     sErrString = CStr(cmSP.Parameters("@poutErrMsg").Value)
                     iErrResultID = CInt(cmSP.Parameters("@poutReturnInd").Value)
+                Catch exRoll As Exception
+                    pobjDB.ErrorStr &= sLogMessage & " " & exRoll.ToString
+                    'Exception raised while rolling back the transaction
+                End Try
+            ElseIf Not cmOrclSP Is Nothing Then
+                Try
                     objBeginTrnObj.Rollback()
+                    sErrString = CStr(cmOrclSP.Parameters("p_poutErrMsg").Value)
+                    iErrResultID = CInt(cmOrclSP.Parameters("p_poutReturnInd").Value)
                 Catch exRoll As Exception
                     pobjDB.ErrorStr &= sLogMessage & " " & exRoll.ToString
                     'Exception raised while rolling back the transaction
@@ -319,6 +328,8 @@ Partial Public Class dDailytransactions
             ' False set above.
             Throw (LANVOVEXError(ex, "CreateATMOfflineTransThroughSP", g_modName, True))
         Finally
+            If Not cmSP Is Nothing Then cmSP.Dispose()
+            If Not cmOrclSP Is Nothing Then cmOrclSP.Dispose()
             cmSP = Nothing
             cmOrclSP = Nothing
         End Try
