@@ -345,6 +345,8 @@ Partial Public Class dDailytransactions
             ' False result.
             Throw LANVOVEXError(ex, "CreateATMOnlineTransThroughSP", g_modName, True)
         Finally
+            If cmSP IsNot Nothing Then cmSP.Dispose()
+            If cmOracleSP IsNot Nothing Then cmOracleSP.Dispose()
             cmSP = Nothing
             cmOracleSP = Nothing
         End Try
