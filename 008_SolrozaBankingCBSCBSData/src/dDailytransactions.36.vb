@@ -64,12 +64,12 @@ Partial Public Class dDailytransactions
                 "a.name,a.customernumber as custno, a.openingbalance as opbal,NVL(NVL((select NVL(clearbalance,0) from accountmaster" & _
                 " where acno=a.acno),(select NVL(clearbalance,0) from glpl where acno=a.acno)),0) clbal, " & _
                 "case when crdr<4 then amount else 0 end credit,case when crdr>3 then amount " & _
-                "else 0 end debit,isnull(a.openingbalance,0) balance,a.basetype as basetype, " & _
-                "a.currencycode,at.alphacode,at.code as atype,c.Emailid,d.ValueDate,br.alphacode as bralpha " & _
+                "else 0 end debit,NVL(a.openingbalance,0) balance,a.basetype as basetype, " & _
+                "a.currencycode,at.alphacode,at.code as atype,c.Emailid,d.ValueDate,br.alphacode as bralpha,d.type " & _
                 " from dailytransactions d,accounts a left outer join Customer c on a.customernumber=c.code  " & _
                 ",accounttype at,branchmaster br " & _
                 "where d.branchcode=br.code and a.actype=at.code and a.currencycode=at.currencycode and d.acno=a.acno " & _
-                "and d.authorised=1 and IsNull(d.status,0)=0 and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc
+                "and d.authorised=1 and NVL(d.status,0)=0 and (d.type<27 or d.type is null) and d.acno between " & pFromAc & " and " & pToAc
 
                 ' Only accounts queued in TodayStmtPrnAcs with status 0 are listed. Accounts that
                 ' have an IOReturn row with a status other than 9 are left out.
@@ -106,16 +106,16 @@ Partial Public Class dDailytransactions
                 End If
             End If
 
-            ' A to-date before the working date takes rows from monthlytransactions instead. These
+            ' A to-date on or before the working date takes rows from monthlytransactions too. These
             ' run from each account's own statementdate up to pToDate.
-            If pToDate < pWorkingDate Then
+            If pToDate <= pWorkingDate Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     If pToDate = pWorkingDate Then
                     Else
-                        sAltTable = "Create Table " & sTempTable
+                        sAltTable = "Create Table " & sTempTable & " as"
                     End If
                     sAltTable = sAltTable & " Select m.acno as acno,m.trndate as tdate,NVL((select " & _
-                    "name from transactiontype where code=d.type),'') trntype,m.particulars, " & _
+                    "name from transactiontype where code=m.type),'') trntype,m.particulars, " & _
                     "m.chequenumber,m.depositnumber,m.crdr,m.amount,m.auto as recno,m.branchcode," & _
                     "a.name,a.customernumber as custno, " & _
                     "m.openingbalance as opbal,m.closingbalance as clbal,case when crdr<4 then" & _
