@@ -140,6 +140,12 @@ Partial Public Class dDailytransactions
         Catch ex As Exception
             Throw LANVOVEXError(ex, m_MthdName, g_modName, True)
         Finally
+            If DBType = 2 AndAlso strTempTableName.Length > 0 Then
+                Try
+                    ExecuteQuery(" drop table " & strTempTableName, True, 180)
+                Catch
+                End Try
+            End If
 
             strSQL = Nothing
         End Try
@@ -263,7 +269,7 @@ Partial Public Class dDailytransactions
                         " where d.scrollid=dl.scrollid and d.crdr=6 and  d.authorised=0 and nvl(d.status,0)=0 and d.branchcode=dl.branchcode)) as dramt, 0 as diff," & _
                         "dl.entrynode,max((select alphacode from users where code=dl.operator)) as doperator, 0 as TrsfBatchEnum  ,dl.operator as operatorid " & _
                         " from dailytransactions dl  " & _
-                        " where   crdr in (3,6) and authorised=0 and nvl(status,0)=0 and scrollid >0  and dl.branchcode=" & lgBranchId & " group by branchcode,scrollid,crdr,entrynode,operator  " & _
+                        " where   crdr in (3,6) and authorised=0 and nvl(status,0)=0 and scrollid >0  and dl.VoucherTakenFrom<>13 and dl.VoucherTakenFrom<>1056  and dl.branchcode=" & lgBranchId & " group by branchcode,scrollid,crdr,entrynode,operator  " & _
                         " order by scrollid"
             Else
                 ' diff is cast to decimal so the column is typed decimal, not integer, in the
