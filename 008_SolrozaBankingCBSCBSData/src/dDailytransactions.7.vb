@@ -81,7 +81,7 @@ Partial Public Class dDailytransactions
                 strRange = strRange & " And D.CrDr=" & DailyType.TDTrans & " and " & GetIsNullForSQL() & "(d.systemgenerated,0) = 0 and D.TDBatchNumber not in (select d1.TDBatchNumber from dailytransactions d1 where d1.crdr in (1,4)) "
             ElseIf pSelOption = 0 Then
                 If pOnlyNonTD Then
-                    strRange &= " And (D.CrDr in (1,2,4,5,3,6) or (D.CrDr in (3,6) and D.VoucherTakenFrom=13))"
+                    strRange &= " And (D.CrDr in (1,2,4,5) or (D.CrDr in (3,6) and D.VoucherTakenFrom=13))"
                 Else
                     ' Rows with crdr 3 and 6 are listed only when their batch also holds a crdr 1
                     ' or 4 row.
