@@ -273,13 +273,13 @@ Partial Public Class dDailytransactions
                                 "then (select top 1 dr.acno from dailytransactions dr  " & _
                                 "where(dr.TDBatchNumber = d.TDBatchNumber " & _
                                 "And dr.transactioncode = " & iBranchId & " ) " & _
-                                "and IsNull(d.status,0)=0 and dr.crdr = 6) " & _
+                                "and IsNull(dr.status,0)=0 and dr.crdr = 6) " & _
                                 "else d.acno end as acno , " & _
                                 " case when d.fundstrf=1 " & _
                                 "then (select top 1 dr.Chequenumber from dailytransactions dr  " & _
                                 "where(dr.TDBatchNumber =  d.TDBatchNumber " & _
                                 "And dr.transactioncode = " & iBranchId & " ) " & _
-                                "and IsNull(d.status,0)=0 and dr.crdr = 6) " & _
+                                "and IsNull(dr.status,0)=0 and dr.crdr = 6) " & _
                                 "else d.Chequenumber end as Chequenumber," & _
                                 "DepositNumber,Status,Type,CrDr,Amount,WorkingBalance, " & _
                                 "Particulars,AcType,LedgerNumber," & _
@@ -501,12 +501,11 @@ Partial Public Class dDailytransactions
             rsTemp = OpenDataTable(strSQL, TableName, True)
             If Not rsTemp Is Nothing Then
                 If rsTemp.Rows.Count <> 0 Then
-                    ' When both auto and branch are given, the caller's own row is skipped. Only
-                    ' rows of the same branch with a different auto count, and matches from other
-                    ' branches are ignored.
+                    ' When both auto and branch are given, the caller's own row is skipped. Any
+                    ' other row counts, including matches from other branches.
                     If ((auto_Renamed <> 0) And (BranchCode <> 0)) Then
                         For Each rsRow In rsTemp.Rows
-                            If rsRow.Item("branchcode") = BranchCode And rsRow.Item("auto") <> auto_Renamed Then
+                            If rsRow.Item("branchcode") <> BranchCode Or rsRow.Item("auto") <> auto_Renamed Then
                                 IsChequeInTransaction = True
                             End If
                         Next
