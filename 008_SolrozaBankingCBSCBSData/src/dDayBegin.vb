@@ -75,6 +75,7 @@ Public Class dDayBegin
 	Public Function UpdateBranchesHavingSameDayClearing() As Boolean
 		Try
 			ExecuteQuery("Update branchmaster Set clgpresentationdate=workingdate where samedayclgposting=1", True, 180)
+			UpdateBranchesHavingSameDayClearing = True
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "UpdateBranchesHavingSameDayClearing", gModuleName, True)
 		End Try
@@ -134,7 +135,7 @@ Public Class dDayBegin
 				strQRY = "Insert into ClearingTrnHistory Select *  from clearingtransactions where " & GetIsNullForSQL() & "(status,0) = 1 or " & GetIsNullForSQL() & "(status,0) = 3"
 				ExecuteQuery(strQRY, True, 180)
 			Catch ex As Exception
-
+				Throw
 			End Try
 
 			' This filter must stay identical to the insert above so that only rows that were
@@ -271,7 +272,7 @@ Public Class dDayBegin
 			If DBType = DataBaseTypeEnum.SQLServer Then
 				strQRY = "select * from runningnumbers where UPPER(isnull(tablename,''))  <> '' "
 			Else
-				strQRY = "select * from runningnumbers where UPPER(nvl(tablename,''))  <> '' "
+				strQRY = "select * from runningnumbers where trim(tablename) is not null "
 			End If
 			' Any other value adds no filter, so every row with a tablename is returned.
 			If pEnumIntialiseWhen = Enums.EnumClass.RunningNumberIntialiseWhen.Daily Then
@@ -392,7 +393,7 @@ Public Class dDayBegin
 					strQRY = strQRY & _
 								" WHERE a.acno IN ( SELECT a.AcNo FROM accounts a, accountmaster g " &
 											 "WHERE a.acno = g.acno " &
-											 " and accounts.basetype=5 and  nvl(g.InterestIndDr,0)=2 and nvl(g.NPACode,0) > 0" &
+											 " and a.basetype=5 and  nvl(g.InterestIndDr,0)=2 and nvl(g.NPACode,0) > 0" &
 											 " AND (a.openingbalance) <> (" &
 												   "NVL (g.clearbalance, 0) + NVL (g.pendingclg, 0) + NVL (g.penalaccumulatedint, 0) " &
 												   "+ NVL (g.accumulatedint, 0)" &
@@ -616,7 +617,7 @@ Public Class dDayBegin
 
 				' datediff(d, ...) counts the day boundaries crossed between the two dates, so
 				' the time of day is ignored.
-				strSQL = strSQL & " and am.LastOperationDate is not null and datediff(d,isnull(am.lastoperationdate,a.openingdate),'" & GetDateStringForSQL(pDate, False) & "') >= " & IIf(blnDormant = False, "ac.inoperativeperiod", "ac.DormentPeriod")
+				strSQL = strSQL & " and datediff(d,isnull(am.lastoperationdate,a.openingdate),'" & GetDateStringForSQL(pDate, False) & "') >= " & IIf(blnDormant = False, "ac.inoperativeperiod", "ac.DormentPeriod")
 				If blnDormant = False Then
 					strSQL = strSQL & " and ac.inoperativeperiod>0 "
 				Else
@@ -779,7 +780,7 @@ Public Class dDayBegin
 		Try
 			tdate = CDate(pDate)
 			If DBType = DataBaseTypeEnum.Oracle Then
-				strSQL = "update customer set minor=0 where minor=1 and (birthdate is not null and (birthdate-to_date('" & GetDateStringForSQL(tdate, False) & "')) > 6574) and basetype=" & 1
+				strSQL = "update customer set minor=0 where minor=1 and (birthdate is not null and (to_date('" & GetDateStringForSQL(tdate, False) & "')-birthdate) > 6574) and basetype=" & 1
 			Else
 				strSQL = "update customer set minor=0 where minor=1 and datediff(d,birthdate,'" & tdate.ToString(SQLDATEFORMAT(False)) & "')>6574 and basetype=" & 1
 			End If
@@ -1080,8 +1081,8 @@ Public Class dDayBegin
 				strSQL = "CREATE  INDEX IDX_ACTYPE_" & strTableName & " ON " & strTableName & "(ACTYPE) "
 			Else
 				strSQL = "CREATE  INDEX [IDX_ACTYPE_" & strTableName & "] ON [dbo].[" & strTableName & "]([ACTYPE]) ON [History]"
-				ExecuteQuery(strSQL, True, 180)
 			End If
+			ExecuteQuery(strSQL, True, 180)
 			If DBType = DataBaseTypeEnum.Oracle Then
 				strSQL = "CREATE  INDEX IDX_TYPE_" & strTableName & " ON " & strTableName & "(TYPE) "
 			Else
@@ -1461,12 +1462,12 @@ Public Class dDayBegin
 				strQRY = dbHelper.GetSelectQuery("Customer", "c") & _
 					", CustomerTypeControl ct where c.customertype=ct.CustomerType " & _
 					" and nvl(c.IsInoperative,0)=0 and c.LastAcCloseDate is not null and nvl(ct.InoperativePeriod,0) > 0" & _
-					" and (c.LastAcCloseDate + ct.InoperativePeriod) >= '" & GetDateStringForSQL(pWorkingDate, False) & "' "
+					" and (c.LastAcCloseDate + ct.InoperativePeriod) <= '" & GetDateStringForSQL(pWorkingDate, False) & "' "
 			Else
 				strQRY = dbHelper.GetSelectQuery("Customer", "c") & _
 					", CustomerTypeControl ct where c.customertype=ct.CustomerType " & _
 					" and isnull(c.IsInoperative,0)=0 and c.LastAcCloseDate is not null and isnull(ct.InoperativePeriod,0) > 0" & _
-					" and DATEADD(day,ct.InoperativePeriod,c.LastAcCloseDate) >= '" & GetDateStringForSQL(pWorkingDate, False) & "'"
+					" and DATEADD(day,ct.InoperativePeriod,c.LastAcCloseDate) <= '" & GetDateStringForSQL(pWorkingDate, False) & "'"
 			End If
 			dTable = OpenDataTable(strQRY, "Customer", True)
 			If dTable.Rows.Count > 0 Then
@@ -1624,6 +1625,7 @@ Public Class dDayBegin
 			' daily transaction.
 			strSQL = "update trnaudit set BusinessDate ='" & GetDateStringForSQL(pobjDB.TrnDate, False) & "' where trnmode = 1 and businessdate ='" & GetDateStringForSQL(pobjDB.dlyOfflineTrnDate, False) & "' and dailyauto = " & pobjDB.dlyOfflineAuto & " and acno = " & pobjDB.Acno
 			ExecuteQuery(strSQL, pConnObj, pTransObj)
+			MarkUpdateOfflineTrn = True
 
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "MarkUpdateOfflineTrn", gModuleName, True)
@@ -1689,7 +1691,7 @@ Public Class dDayBegin
 			strSQL = "update  AccountDailyProduct   set debitinterest =drintrate * debitproduct * 1 /36500 from AccountDailyProduct   where drintrate > 0 and debitproduct <>0"
 			ExecuteQuery(strSQL, True, 180)
 		Catch ex As Exception
-
+			Throw LANVOVEXError(ex, "GenerateDailyProductForAccounts", gModuleName, True)
 		End Try
 
 	End Sub
@@ -1717,10 +1719,10 @@ Public Class dDayBegin
 				strSql = strSql & " and a.acno = " & pAcNo & " and a.acno not in(select jpsacno from MHCJPSTOPEL) "
 			End If
 			ExecuteQuery(strSql, True, 180)
-
+			ConvertJPSToPEL = True
 
 		Catch ex As Exception
-
+			Throw LANVOVEXError(ex, "ConvertJPSToPEL", gModuleName, True)
 		End Try
 	End Function
 	Public Function TransferFromDailyToMonthlyTableBULKCOPY(ByVal dtTrnDate As Date) As Boolean
@@ -1786,7 +1788,7 @@ Public Class dDayBegin
 
 
 			coCmd = Nothing
-			reader.Dispose()
+			If reader IsNot Nothing Then reader.Dispose()
 			coCmd = Nothing
 		End Try
 
