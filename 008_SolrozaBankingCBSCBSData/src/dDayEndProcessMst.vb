@@ -165,7 +165,7 @@ Public Class dDayEndProcessMst
             ExecuteQuery(sSQL, True, 180)
             sSQL = " update receivableproduct set NPAInterest = 0  where NPAInterest < 0 "
             ExecuteQuery(sSQL, True, 180)
-
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateReceivableProduct", gModuleName, True)
@@ -201,7 +201,7 @@ Public Class dDayEndProcessMst
 
 
             ExecuteQuery(sSQL, True, 180)
-
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateProductForReceivableProd", gModuleName, True)
         End Try
@@ -276,7 +276,7 @@ Public Class dDayEndProcessMst
             ExecuteQuery(sSQL, True, 180)
             sSQL = " update receivableproduct set NPAInterest = 0  where NPAInterest < 0 "
             ExecuteQuery(sSQL, True, 180)
-
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateReceivableProductForUtility", gModuleName, True)
