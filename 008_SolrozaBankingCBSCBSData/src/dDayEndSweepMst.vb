@@ -118,6 +118,7 @@ Public Class dDayEndSweepMst
             sSql.Append("select f.auto,f.branchcode,b.name as BranchName,fromacno,a.name as FName,am.clearbalance,am.freezingamount,toacno ,a1.name  as TName")
             sSql.Append(" From DayEndSweepMst f,accounts a,branchmaster b ,accounts a1,accountmaster am ")
             sSql.Append(" where f.fromacno = a.acno And f.branchcode = b.code And f.toacno = a1.acno and b.code=" & intBranchcode & "  and a.acno =am.acno and " & GetIsNullForSQL() & "(am.clearbalance,0) > 0")
+            sSql.Append(" and " & GetIsNullForSQL() & "(f.status,0) = 0")
             GetListWithName = OpenDataTable(sSql.ToString(), "", True)
 
 
