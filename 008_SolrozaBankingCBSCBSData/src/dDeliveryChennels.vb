@@ -198,10 +198,10 @@ Public Class dDeliveryChennels
             If (DBType = 2) Then
                 'OracleServer
                 StrSql = " select TrnDate,valuedate,CreditDebit,particulars,amount,auto,entrytime,chequenumber,currencycode from " & _
-                         " (select TrnDate,decode(crdr , 4 , 'CR' ,'DR') as CreditDebit, particulars, amount, auto,entrytime,nvl(chequenumber,0) as chequenumber,nvl(currencycode,'') as currencycode from DailyTransactions where  NVL(Status,0) = 0 and Type < 26 and Authorised = 1 and acno = " & _
-                         pAcno & varCheck & " union all  select TrnDate,valuedate, decode(crdr , 4 ,'CR' ,'DR') as CreditDebit , particulars, amount, auto,entrytime,nvl(chequenumber,0) as chequenumber,nvl(currencycode,'') as currencycode from MonthlyTrnView where NVL(Status,0) = 0 and Type < 26 and Authorised = 1 and acno = " & _
+                         " (select TrnDate,valuedate,decode(sign(crdr - 4) , -1 , 'CR' ,'DR') as CreditDebit, particulars, amount, auto,entrytime,nvl(chequenumber,0) as chequenumber,nvl(currencycode,'') as currencycode from DailyTransactions where  NVL(Status,0) = 0 and Type < 26 and Authorised = 1 and acno = " & _
+                         pAcno & varCheck & " union all  select TrnDate,valuedate, decode(sign(crdr - 4) , -1 ,'CR' ,'DR') as CreditDebit , particulars, amount, auto,entrytime,nvl(chequenumber,0) as chequenumber,nvl(currencycode,'') as currencycode from MonthlyTrnView where NVL(Status,0) = 0 and Type < 26 and Authorised = 1 and acno = " & _
                          pAcno & varCheck & " and TrnDate between '" & GetDateStringForSQL(LastWorkingDate.AddMonths(-1 * pLastMonths)) _
-                         & "' and '" & GetDateStringForSQL(LastWorkingDate) & "' order by TrnDate desc, entrytime desc) Ab  Where RowNum < " & NumberOfTransactions.ToString
+                         & "' and '" & GetDateStringForSQL(LastWorkingDate) & "' order by TrnDate desc, entrytime desc) Ab  Where RowNum <= " & NumberOfTransactions.ToString
             Else
                 ' A nonzero offline mode adds offlinetrn rows for the working date whose
                 ' updatestatus is still 0 or NULL. DailyTransactions is read without a date range
@@ -255,7 +255,7 @@ Public Class dDeliveryChennels
                     ValueStr &= TrnStr & Chr(9)
                     TrnStr = IIf(IsDBNull(mRowTrn("currencycode")), 0, mRowTrn("currencycode"))
                     ValueStr &= TrnStr & Chr(9)
-                    TrnStr = IIf(IsDBNull(mRowTrn("valuedate")), "", CDate(mRowTrn("valuedate")).ToString("dd-MMM-yyyy", usCulture))
+                    TrnStr = If(IsDBNull(mRowTrn("valuedate")), "", CDate(mRowTrn("valuedate")).ToString("dd-MMM-yyyy", usCulture))
                     ValueStr &= TrnStr & "|"
                     Ctr += 1
                     ' The count is checked after the record is appended, so at most
@@ -352,7 +352,7 @@ Public Class dDeliveryChennels
                 ' offset pChqNo - ChequeNumber + 1. For a book starting at 500101, cheque 500104
                 ' reads the 4th character. 0 means Unpaid, 1 Paid and 2 Stop Pay; any other digit
                 ' falls to Case Else. A non-digit character makes CShort throw.
-                Indicator = CShort(Mid(dtChqBook.Rows(0).Item("PaidInd"), pChqNo - dtChqBook.Rows(0).Item("ChequeNumber") + 1, 1))
+                Indicator = CShort(Mid(dtChqBook.Rows(0).Item("PaidInd").ToString.PadRight(pChqNo - dtChqBook.Rows(0).Item("ChequeNumber") + 1, "0"), pChqNo - dtChqBook.Rows(0).Item("ChequeNumber") + 1, 1))
                 Select Case Indicator
                     Case 0
                         ' Every outcome returns the same four fields, each followed by "|":
@@ -435,20 +435,25 @@ Public Class dDeliveryChennels
             ' the method returns False.
             If dtChequeBook.Rows.Count <> 0 Then
                 mRow = dtChequeBook.Rows(0)
-                PaidIndicator = mRow.Item("PaidInd")
+                PaidIndicator = mRow.Item("PaidInd").ToString.PadRight(pChqNo - mRow.Item("ChequeNumber") + 1, "0")
                 ' Mid used as a statement overwrites one character in place. The digit at this
                 ' cheque's offset becomes 2 (Stop Pay), the code GetChequeStatus reads back. For a
                 ' book at 500101, cheque 500103 turns "000..." into "002...".
                 Mid(PaidIndicator, pChqNo - mRow.Item("ChequeNumber") + 1, 1) = 2
                 ' The stop covers this single cheque only (Pages 1). It is written with Status 0
                 ' and Authorised 1, the filters GetChequeStatus uses, so the stop is visible to
-                ' that lookup as soon as the insert succeeds.
+                ' that lookup once PaidInd is written back to the cheque book below.
                 StrSql = "Insert into StopPayment (Auto,BranchCode,Acno,ChequeAlpha," & _
                          "ChequeNumber,Pages, StopPayDate, StopPayTime, Amount, Favouring, Status, Authorised) " & _
                          " values (" & Auto & "," & mRow.Item("BranchCode") & "," & pAcno & ",'" & mRow.Item("ChequeAlpha") & "'," & pChqNo & _
-                         ",1,'" & Now & "','" & Now & "'," & _
-                         pAmt & ",'" & pParticulars.Replace("'", "''") & "',0,1)"
+                         ",1,'" & GetDateStringForSQL(Now) & "','" & Now.ToString(usCulture) & "'," & _
+                         pAmt.ToString(usCulture) & ",'" & pParticulars.Replace("'", "''") & "',0,1)"
                 ExecuteQuery(StrSql, True, 180)
+                Dim cmd As Common.DbCommand = GetDataCommand("Update ChequeBook set PaidInd = @p0 WHERE Indicator <> 9 AND Authorised = 1 and Acno = @p1 and ChequeNumber = @p2")
+                AddParams(cmd, New Object() {PaidIndicator, pAcno, mRow.Item("ChequeNumber")})
+                cmd.ExecuteNonQuery()
+                cmd.Dispose()
+                cnClose()
                 dtChequeBook.Rows(0).Item("PaidInd") = PaidIndicator
                 StopPayCheque = True
             Else
@@ -649,15 +654,13 @@ Public Class dDeliveryChennels
                             ''Append Account number.
                             toReturn.Append(dtChqBook.Rows(cnt).Item("Acno") & "^")
 
-                            ' This stop-payment lookup filters by customer, not by the Acno of the
-                            ' current book row. With several matching accounts, the first
-                            ' authorised stop among all of them is reported under each Case 2
-                            ' record.
+                            ' The stop-payment lookup uses the current book row's Acno, so each
+                            ' account's record shows its own stop.
                             StrSql = "SELECT Acno, StopPayDate, " & GetIsNullForSQL() & "(Amount,0) as Amount" & _
                                         " FROM StopPayment WHERE Authorised = 1 and " & _
                                         pChqNo & " BETWEEN ChequeNumber AND ChequeNumber + Pages - 1 AND " & _
-                                        "Acno in (select acno from Accounts where CustomerNumber = " & _
-                                        pCustNo & ")"
+                                        "Acno = " & _
+                                        dtChqBook.Rows(cnt).Item("Acno")
 
                             dtChqStopPay = OpenDataTable(StrSql, dtChqStopPay, TableName)
                             With dtChqStopPay
@@ -747,12 +750,12 @@ Public Class dDeliveryChennels
             ' rows whose Status is NULL are not returned. The window here is fixed at six months.
             If (DBType = 2) Then
                 'OracleServer
-                StrSql = " select TrnDate,decode(crdr , 4 , 'CR' ,'DR') as CreditDebit, particulars, amount, auto " & _
+                StrSql = " select TrnDate,decode(sign(crdr - 4) , -1 , 'CR' ,'DR') as CreditDebit, particulars, amount, auto " & _
                          " from DailyTransactions " & _
                          " where Status = 0 and Type < 26 and Authorised = 1 and acno = " & _
                          pAcno & _
                          " union all " & _
-                         " select TrnDate, decode(crdr , 4 ,'CR' ,'DR') as CreditDebit , particulars, amount, auto " & _
+                         " select TrnDate, decode(sign(crdr - 4) , -1 ,'CR' ,'DR') as CreditDebit , particulars, amount, auto " & _
                          " from MonthlyTransactions " & _
                          " where Status = 0 and Type < 26 and Authorised = 1 and acno = " & _
                          pAcno & _
@@ -802,11 +805,11 @@ Public Class dDeliveryChennels
                     Dim mRowTrn As DataRow
                     For Each mRowTrn In .Rows
                         ' Each ATM record is fixed width with no separator. It holds the TrnDate
-                        ' formatted "ddMMYY", one character of CreditDebit and three of
+                        ' formatted "ddMMyy", one character of CreditDebit and three of
                         ' Particulars, then the amount in hundredths, zero-padded to 12 digits. An
                         ' amount of 1234.50 becomes "000000123450".
                         ValueStr = ValueStr & _
-                                    Format(mRowTrn.Item("TrnDate"), "ddMMYY") & _
+                                    Format(mRowTrn.Item("TrnDate"), "ddMMyy") & _
                                     Left(mRowTrn.Item("CreditDebit") + Space(1), 1) & _
                                     Left(mRowTrn.Item("Particulars") + Space(3), 3) & _
                                     Format(mRowTrn.Item("Amount") * 100, "000000000000")
@@ -867,7 +870,7 @@ Public Class dDeliveryChennels
                         " (select t1.tdbatchnumber from dailytransactions t1, IBBeneficiaryAccounts ibf1, IBUserMaster ib, Accounts ac1 " & _
                         " where t1.TrnDate=d.TrnDate and t1.TransactionCode=d.TransactionCode and t1.VoucherTakenFrom=d.VoucherTakenFrom and crdr<4  " & _
                         " and t1.acno=ibf1.AcNo and ibf1.UserId=ib.UserId and ibf1.Acno=ac1.Acno and ib.CustId<>ac1.CustomerNumber ) " & _
-                        " order by TrnDate desc, entrytime desc) Ab  Where RowNum < " & NumberOfTransactions.ToString
+                        " order by TrnDate desc, entrytime desc) Ab  Where RowNum <= " & NumberOfTransactions.ToString
             Else
                 ' A third-party transfer here is a debit (crdr > 3) from voucher sources 1006 or
                 ' 1003. Its TDBatchNumber must also have a credit leg (crdr < 4) into a
@@ -977,7 +980,7 @@ Public Class dDeliveryChennels
                         "and acno = " & pAcno & " and crdr > 3 and VoucherTakenFrom=" & 1008 & " " & _
                         "and TrnDate between '" & GetDateStringForSQL(LastWorkingDate.AddMonths(-1 * pLastMonths)) _
                         & "' and '" & GetDateStringForSQL(LastWorkingDate) & "' " & _
-                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum < " & NumberOfTransactions.ToString
+                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum <= " & NumberOfTransactions.ToString
 
             Else
                 StrSql = " select top " & NumberOfTransactions.ToString & " TrnDate,CreditDebit,particulars,amount,auto,entrytime,chequenumber,currencycode,valuedate  from (" & _
@@ -1018,7 +1021,7 @@ Public Class dDeliveryChennels
                     ValueStr &= TrnStr & Chr(9)
                     ' A missing value date is written as 0, while a missing TrnDate is written as
                     ' an empty field.
-                    TrnStr = IIf(IsDBNull(mRowTrn("valueDate")), 0, CDate(mRowTrn("valueDate")).ToString("dd-MMM-yyyy", usCulture))
+                    TrnStr = If(IsDBNull(mRowTrn("valueDate")), "0", CDate(mRowTrn("valueDate")).ToString("dd-MMM-yyyy", usCulture))
                     ValueStr &= TrnStr & "|"
                     CtrlctrlNumber += 1
                     If CtrlctrlNumber >= NumberOfTransactions Then
@@ -1066,7 +1069,7 @@ Public Class dDeliveryChennels
                         "and acno = " & pAcno & " and crdr > 3 and VoucherTakenFrom=" & 1065 & " " & _
                         "and TrnDate between '" & GetDateStringForSQL(LastWorkingDate.AddMonths(-1 * pLastMonths)) _
                         & "' and '" & GetDateStringForSQL(LastWorkingDate) & "' " & _
-                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum < " & NumberOfTransactions.ToString
+                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum <= " & NumberOfTransactions.ToString
 
             Else
                 StrSql = " select top " & NumberOfTransactions.ToString & " TrnDate,CreditDebit,particulars,amount,auto,entrytime,chequenumber,currencycode,valuedate  from (" & _
@@ -1103,7 +1106,7 @@ Public Class dDeliveryChennels
                     ValueStr &= TrnStr & Chr(9)
                     TrnStr = IIf(IsDBNull(mRowTrn("currencycode")), 0, mRowTrn("currencycode"))
                     ValueStr &= TrnStr & Chr(9)
-                    TrnStr = IIf(IsDBNull(mRowTrn("valuedate")), 0, CDate(mRowTrn("valuedate")).ToString("dd-MMM-yyyy", usCulture))
+                    TrnStr = If(IsDBNull(mRowTrn("valuedate")), "0", CDate(mRowTrn("valuedate")).ToString("dd-MMM-yyyy", usCulture))
                     ValueStr &= TrnStr & "|"
                     CtrlctrlNumber += 1
                     If CtrlctrlNumber >= NumberOfTransactions Then
@@ -1154,7 +1157,7 @@ Public Class dDeliveryChennels
                         " (select t1.tdbatchnumber from dailytransactions t1, IBBeneficiaryAccounts ibf1, IBUserMaster ib, Accounts ac1 " & _
                         " where t1.TrnDate=d.TrnDate and t1.TransactionCode=d.TransactionCode and t1.VoucherTakenFrom=d.VoucherTakenFrom and crdr<4  " & _
                         " and t1.acno=ibf1.AcNo and ibf1.UserId=ib.UserId and ibf1.Acno=ac1.Acno and ib.CustId<>ac1.CustomerNumber ) " & _
-                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum < " & NumberOfTransactions.ToString
+                         " order by TrnDate desc, entrytime desc) Ab  Where RowNum <= " & NumberOfTransactions.ToString
             Else
                 StrSql = " select top " & NumberOfTransactions.ToString & " TrnDate,CreditDebit,particulars,amount,auto,entrytime,chequenumber,currencycode,cracno  from (" & _
                         "select TrnDate, 'DR' as CreditDebit, particulars, amount, auto,entrytime,isnull(chequenumber,0) as  chequenumber," & _
