@@ -65,6 +65,7 @@ Public Class dDepositBooking
                          " where Auto=" & pClgAuto & _
                          " and TrnDate='" & GetDateStringForSQL(pClgTrnDate, False) & "'" & _
                          " and BranchCode=" & pClgBranch, True, 180)
+            UpdateFDAutoInClg = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
@@ -76,6 +77,7 @@ Public Class dDepositBooking
 
             ExecuteQuery("Update DepositBooking set PostingStatus=" & pPostingStatus & _
                          " where AutoNo=" & pAutoNo, True, 180)
+            UpdateFDBookingStatus = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateFDBookingStatus", gModuleName, True)
@@ -91,6 +93,7 @@ Public Class dDepositBooking
             ExecuteQuery("Update DepositBooking set PostingStatus=3,DailyAuto=" & pDailyAuto & _
                          ",DailyTrnDate='" & GetDateStringForSQL(pDailyTrnDate, False) & "',DepNo=" & pDepNo & _
                          " where AutoNo=" & pAutoNo, True, 180)
+            UpdateFDBookingReleaseStatus = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateFDBookingReleaseStatus", gModuleName, True)
