@@ -123,7 +123,7 @@ Public Class dDepositRatePatternFixedFloat
             Dim sQuery As String
             GetList = Nothing
 
-            sQuery = String.Format("SELECT * FROM {0} ORDER BY Code", TableName)
+            sQuery = String.Format("SELECT * FROM {0} ORDER BY Code", "DepositRatePatternFixedFloat")
             GetList = OpenDataTable(sQuery, TableName)
 
         Catch exp As Exception
