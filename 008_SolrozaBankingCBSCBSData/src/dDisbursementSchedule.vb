@@ -44,10 +44,12 @@ Public Class dDisbursementSchedule
             If dt.Rows.Count = 0 Then
                 Exit Function
             End If
-            ' Reading a field of a deleted row throws, so the lookup runs only when the first row
-            ' is not deleted.
+            ' Reading a current field of a deleted row throws, so a deleted first row gives its
+            ' account from the original version.
             If Not dt.Rows(0).RowState = System.Data.DataRowState.Deleted Then
                     iDisbNo = getnextDisbNo(dt.Rows(0)("AcNo"))
+            Else
+                    iDisbNo = getnextDisbNo(dt.Rows(0)("AcNo", DataRowVersion.Original))
             End If
             For Each dr As DataRow In dt.Rows
                 If dr.RowState = DataRowState.Added Then
