@@ -179,6 +179,7 @@ Public Class dDocumentReceiveMaster
             ' Removes received documents for this security across every account and limit.
             sQuery = "Delete From DocumentReceiveMaster Where SecurityId = " & pSecuId
             ExecuteQuery(sQuery, True, 180)
+            DeleteRecords = True
 
         Catch ex As Exception
 
