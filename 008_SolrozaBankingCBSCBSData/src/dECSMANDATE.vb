@@ -13,7 +13,7 @@ Public Class dECSMANDATE : Inherits DataCommon
     Public Function GetRecord(Optional ByRef sQuery As String = "") As DataTable
         Try
             If sQuery.Trim = "" Then
-                sQuery = GetSelectQuery("ECSECSMANDATE")
+                sQuery = GetSelectQuery("ECSMANDATE")
             End If
             Return OpenDataTable(sQuery, TableName, True)
         Catch Ex As Exception
