@@ -78,6 +78,7 @@ Public Class dECSRBIINVALIDTRANS : Inherits DataCommon
             Next
             sQuery = "update ecsrbiinvalidtrans set status=9 where auto in (" & String.Join(",", autoParts) & ") "
             ExecuteQuery(sQuery, True, 180)
+            Return True
         Catch Ex As Exception
             Throw LANVOVEXError(Ex, "MarkEntryValidByAutoList", gModuleName, True)
         End Try
