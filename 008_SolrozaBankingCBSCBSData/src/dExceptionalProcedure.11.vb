@@ -337,6 +337,8 @@ Partial Public Class dExceptionalProcedure
                 strProcedure.Append("                    END IF; ")
                 strProcedure.Append("                     If p_TOBranchCode <> 9999 THEN   ")
                 strProcedure.Append("                        v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || '';  ")
+                strProcedure.Append("                    ELSE  ")
+                strProcedure.Append("                        v_strSql := v_strSql || ' 1=1 ';  ")
                 strProcedure.Append("                    END IF;      ")
                 strProcedure.Append("                    v_strSql := v_strSql || ' order by branchcode,auto '; ")
                 strProcedure.Append("                    open io_CV1 For v_strSql; ")
@@ -391,6 +393,7 @@ Partial Public Class dExceptionalProcedure
                                     " 			Begin " & vbCrLf & _
                                     " 				set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + '' " & vbCrLf & _
                                     " 			end	 " & vbCrLf & _
+                                    " 			else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
                                     " 					set @strSql = @strSql + ' order by branchcode,auto ' " & vbCrLf & _
                                     " 			Execute SP_ExecuteSQL @strSql " & vbCrLf & _
                                     " 	END " & vbCrLf & _
@@ -446,6 +449,8 @@ Partial Public Class dExceptionalProcedure
                 strProcedure.Append("             end IF; ")
                 strProcedure.Append("             IF p_TOBranchCode <> 9999 THEN   ")
                 strProcedure.Append("                   v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';  ")
+                strProcedure.Append("             ELSE  ")
+                strProcedure.Append("                   v_strSql := v_strSql || ' 1=1 ';  ")
                 strProcedure.Append("             END IF;      ")
                 strProcedure.Append("             v_strSql := v_strSql || ' order by branchcode,auto ';  ")
                 strProcedure.Append("      open io_CV1 For v_strSql; ")
@@ -486,6 +491,7 @@ Partial Public Class dExceptionalProcedure
                                     " 		Begin " & vbCrLf & _
                                     " 			set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
                                     " 		end	 " & vbCrLf & _
+                                    " 		else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
                                     " 				set @strSql = @strSql + ' order by branchcode,auto ' " & vbCrLf & _
                                     " 			Execute SP_ExecuteSQL @strSql " & vbCrLf & _
                                     " 	END " & vbCrLf & _
