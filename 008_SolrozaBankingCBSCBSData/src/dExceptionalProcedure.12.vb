@@ -43,7 +43,7 @@ Partial Public Class dExceptionalProcedure
                 strCreateBuilder.Append("         BEGIN  ")
                 strCreateBuilder.Append("                 v_strSql  := ' select branchcode,acno, remarks from remarks ';  ")
                 ' Both branches leave the WHERE clause open, ending in ' where ' or ' and '; the
-                ' branch condition appended below is what completes it.
+                ' branch condition appended below, or 1=1 for all branches, is what completes it.
                 strCreateBuilder.Append("                 IF p_ExceptionReport = 1 THEN  ")
                 ' Example: with p_ExceptionReport 1, p_StAcno 100, p_EnAcno 200, p_BranchCode 1
                 ' and p_TOBranchCode 5, the query becomes "select branchcode,acno, remarks from
@@ -55,6 +55,7 @@ Partial Public Class dExceptionalProcedure
                 strCreateBuilder.Append("                 END IF; ")
                 strCreateBuilder.Append("                 IF p_TOBranchCode <> 9999 THEN   ")
                 strCreateBuilder.Append("                 v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';  ")
+                strCreateBuilder.Append("                 ELSE v_strSql := v_strSql || ' 1=1 ';  ")
                 strCreateBuilder.Append("                 END IF; ")
                 strCreateBuilder.Append("                      ")
                 strCreateBuilder.Append("                v_strSql := v_strSql || ' order by branchcode,auto '; ")
@@ -111,6 +112,7 @@ Partial Public Class dExceptionalProcedure
 " 		Begin " & vbCrLf & _
 " 			set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
 " 		end	 " & vbCrLf & _
+" 		else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
 " 				set @strSql = @strSql + ' order by branchcode,auto ' " & vbCrLf & _
 " 			Execute SP_ExecuteSQL @strSql " & vbCrLf & _
 " 	END " & vbCrLf & _
@@ -202,6 +204,7 @@ Partial Public Class dExceptionalProcedure
                 strCreateBuilder.Append("           END IF; ")
                 strCreateBuilder.Append("           IF p_TOBranchCode <> 9999 THEN   ")
                 strCreateBuilder.Append("            v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';  ")
+                strCreateBuilder.Append("           ELSE v_strSql := v_strSql || ' 1=1 ';  ")
                 strCreateBuilder.Append("           END IF; ")
                 ' 'Order by' has no leading space, but every path before it ends the text with a
                 ' space, so the words stay separate.
@@ -266,6 +269,7 @@ Partial Public Class dExceptionalProcedure
 " 		Begin " & vbCrLf & _
 " 			set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
 " 		end	 " & vbCrLf & _
+" 		else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
 "         set @strSql = @strSql + 'Order by branchcode ' " & vbCrLf & _
 " 			Execute SP_ExecuteSQL @strSql " & vbCrLf & _
 " 	END " & vbCrLf & _
@@ -339,6 +343,7 @@ Partial Public Class dExceptionalProcedure
                 strCreateBuilder.Append("        end if;  ")
                 strCreateBuilder.Append("        if p_TOBranchCode <> 9999 THEN   ")
                 strCreateBuilder.Append("          v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';  ")
+                strCreateBuilder.Append("        else v_strSql := v_strSql || ' 1=1 ';  ")
                 strCreateBuilder.Append("        end IF;      ")
                 ' Sorting on serialno after acno lists each account's instalments in schedule
                 ' order.
@@ -397,6 +402,7 @@ Partial Public Class dExceptionalProcedure
 " 		Begin " & vbCrLf & _
 " 			set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
 " 		end	 " & vbCrLf & _
+" 		else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
 " 				set @strSql = @strSql + ' order by  branchcode,acno,serialno '	 " & vbCrLf & _
 " 		Execute SP_ExecuteSQL @strSql " & vbCrLf & _
 " 	END " & vbCrLf & _
@@ -481,6 +487,7 @@ Partial Public Class dExceptionalProcedure
                 strCreateBuilder.Append(" end if;")
                 strCreateBuilder.Append(" if  p_TOBranchCode <> 9999 THEN")
                 strCreateBuilder.Append(" v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';")
+                strCreateBuilder.Append(" else v_strSql := v_strSql || ' 1=1 ';")
                 strCreateBuilder.Append(" end IF;")
                 strCreateBuilder.Append(" if p_strDPChkLmtCond = 1 THEN")
                 ' With p_strDPChkLmtCond 1, only limit rows with renewaldate on or after p_TrnDate
@@ -554,6 +561,7 @@ Partial Public Class dExceptionalProcedure
 " 		Begin " & vbCrLf & _
 " 			set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
 " 		end " & vbCrLf & _
+" 		else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
 " 			if @strDPChkLmtCond = 1 " & vbCrLf & _
 " 		Begin " & vbCrLf & _
 " 			Set @strSql = @strSql + ' and renewaldate>=''' + convert(varchar(10),@TrnDate,101) + ''' ' " & vbCrLf & _
