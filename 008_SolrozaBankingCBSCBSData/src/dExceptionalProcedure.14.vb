@@ -31,13 +31,13 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append("TableName    VARCHAR2,")
                 sqlPr.Append("io_cv1       IN OUT   sys_refcursor")
                 sqlPr.Append(")")
-                sqlPr.Append("AS")
+                sqlPr.Append("AS ")
                 sqlPr.Append("v_strsql     VARCHAR (8000);")
                 sqlPr.Append("v_err_code   NUMBER;")
                 sqlPr.Append("v_err_msg    VARCHAR2 (200);")
                 sqlPr.Append("CrDr  smallint;")
                 sqlPr.Append("dtCriteria varchar2(1000);")
-                sqlPr.Append("BEGIN")
+                sqlPr.Append("BEGIN ")
                 sqlPr.Append("v_strsql := '';")
                 ' ReportType drives three things: the status value matched (NVL(a.status,0) =
                 ' ReportType), the date column filtered, and the transaction side CrDr. Type 1
@@ -52,7 +52,7 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append("       dtCriteria	:= ' and a.Renewaldate between ''' || to_Char(FromDate) || ''' and ''' || to_Char(toDate) || '''';")
                 sqlPr.Append("   end if; ")
                 sqlPr.Append("End if;")
-                sqlPr.Append("If ReportType = 9 Then")
+                sqlPr.Append("If ReportType = 9 Then ")
                 sqlPr.Append("CrDr :=4 ;")
                 sqlPr.Append("dtCriteria := ' and a.Closingdate between ''' || to_Char(FromDate)  ||  ''' and ''' || to_Char(toDate) || '''' ; ")
                 sqlPr.Append("end if;")
@@ -74,10 +74,13 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append(" End if;")
 
                 sqlPr.Append("If FromDate <> WorkingDate And ToDate = WorkingDate Then ")
-                sqlPr.Append(" v_strsql  :=  v_strsql + ' union all ' ; ")
+                sqlPr.Append("  If TOBranchCode <> 9999 Then ")
+                sqlPr.Append("  v_strsql := v_strsql  || ' and a.branchcode between ' || to_Char(BranchCode) || ' and  ' || to_Char(TOBranchCode) || ''; ")
+                sqlPr.Append("  End if; ")
+                sqlPr.Append(" v_strsql  :=  v_strsql || ' union all ' ; ")
                 sqlPr.Append("End if; ")
                 sqlPr.Append("  If FromDate <> WorkingDate Then ")
-                sqlPr.Append("v_strsql  := v_strsql +  'select a.acno as macno, a.branchcode, b.alphacode as mactype, c.customernumber,  ")
+                sqlPr.Append("v_strsql  := v_strsql ||  'select a.acno as macno, a.branchcode, b.alphacode as mactype, c.customernumber,  ")
                 sqlPr.Append(" c.name,a.periodmonth,a.perioddays,a.depositamount,a.interestrate,a.maturityamount, ")
                 sqlPr.Append(" a.maturitydate,a.receiptnumber,a.depositnumber,u1.alphacode as operator, ")
                 sqlPr.Append(" u2.alphacode as supervisor, c.openingdate,a.depositdate,c.ledger,b.Code,b.CurrencyCode ")
@@ -89,7 +92,7 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append(" and NVL(a.status,0)=' || cast(ReportType as varchar) || dtCriteria || ' ")
                 sqlPr.Append(" and a.Acno BetWeen ' || cast(FromAcNo as varchar) || ' and ' || cast(ToAcNo as varchar) || ' ")
                 sqlPr.Append(" and a.DepositNumber Between ' || cast(FromDepNo as varchar) || ' and ' ||  cast(ToDepNo as varchar) || ' ")
-                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' + cast(CrDr as varchar); ")
+                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' || cast(CrDr as varchar); ")
                 sqlPr.Append("End if; ")
 
                 ' A TOBranchCode of 9999 means all branches, so no branch range is added. Any
@@ -130,7 +133,7 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append("@ToAcNo		BigInt,")
                 sqlPr.Append("@TableName	VARCHAR(25)")
                 sqlPr.Append(")")
-                sqlPr.Append("AS")
+                sqlPr.Append("AS ")
                 sqlPr.Append("Declare @strSql nvarchar(4000)")
                 ' @CrDr is a single char, so it can be concatenated straight into @strSql. It
                 ' only ever holds 1 or 4.
@@ -139,22 +142,22 @@ Partial Public Class dExceptionalProcedure
                 ' NOCOUNT suppresses row-count messages so the client reads the result set
                 ' directly.
                 sqlPr.Append("SET NOCOUNT ON;")
-                sqlPr.Append("BEGIN TRY")
+                sqlPr.Append("BEGIN TRY ")
                 sqlPr.Append("BEGIN set @strSql  = '' ")
                 sqlPr.Append(" if @ReportType=1 or @ReportType=3 ")
-                sqlPr.Append("Begin")
+                sqlPr.Append("Begin ")
                 sqlPr.Append("set @CrDr=1")
                 ' Style 101 renders dates as 10-character month/day/year text. The text is
                 ' compared to the date column as a quoted literal.
                 sqlPr.Append(" if @ReportType=1 Begin set @dtCriteria	= ' and a.depositdate between ''' + convert(varchar(10),@FromDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + '''' end ")
                 sqlPr.Append(" if @ReportType=3 Begin set @dtCriteria	= ' and a.Renewaldate between ''' + convert(varchar(10),@FromDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + '''' end ")
-                sqlPr.Append("End")
-                sqlPr.Append("if @ReportType=9")
-                sqlPr.Append("Begin")
+                sqlPr.Append("End ")
+                sqlPr.Append("if @ReportType=9 ")
+                sqlPr.Append("Begin ")
                 sqlPr.Append("set @CrDr=4 set @dtCriteria	= ' and a.Closingdate between ''' + convert(varchar(10),@FromDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + '''' ")
-                sqlPr.Append("End")
-                sqlPr.Append("if @ToDate = @WorkingDate")
-                sqlPr.Append("Begin")
+                sqlPr.Append("End ")
+                sqlPr.Append("if @ToDate = @WorkingDate ")
+                sqlPr.Append("Begin ")
                 sqlPr.Append("set @strSql  =  'select a.acno as macno, a.branchcode, b.alphacode as mactype, c.customernumber, ")
                 sqlPr.Append("c.name,a.periodmonth,a.perioddays,a.depositamount,a.interestrate,a.maturityamount, ")
                 sqlPr.Append("a.maturitydate,a.receiptnumber,a.depositnumber,u1.alphacode as operator, ")
@@ -163,15 +166,17 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append(" Where a.acno = mt.acno and mt.operator=u1.code and mt.supervisor=u2.code and")
                 sqlPr.Append(" b.Code = c.Actype And a.acno = c.acno And a.scheme = b.Code And b.CurrencyCode = c.CurrencyCode")
                 sqlPr.Append(" and IsNull(a.status,0)= ' + cast(@ReportType as varchar) + @dtCriteria + ' ")
-                sqlPr.Append(" and D.Acno BetWeen ' + cast(@FromAcNo as varchar) + ' and ' + cast(@ToAcNo as varchar) + ' ")
-                sqlPr.Append(" and D.DepositNumber Between ' + cast(@FromDepNo as varchar) + ' and ' +  cast(@ToDepNo as varchar) + '")
-                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' + @CrDr")
-                sqlPr.Append("End")
-                sqlPr.Append("If @FromDate <> @WorkingDate And @ToDate = @WorkingDate")
-                sqlPr.Append("Begin")
+                sqlPr.Append(" and a.Acno BetWeen ' + cast(@FromAcNo as varchar) + ' and ' + cast(@ToAcNo as varchar) + ' ")
+                sqlPr.Append(" and a.DepositNumber Between ' + cast(@FromDepNo as varchar) + ' and ' +  cast(@ToDepNo as varchar) + '")
+                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' + @CrDr ")
+                sqlPr.Append("End ")
+                sqlPr.Append("If @FromDate <> @WorkingDate And @ToDate = @WorkingDate ")
+                sqlPr.Append("Begin ")
+                sqlPr.Append("if @TOBranchCode <> 9999 ")
+                sqlPr.Append("set @strSql = @strSql + ' and a.branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' ")
                 sqlPr.Append("set @strSql  =  @strSql + ' union all ' ")
-                sqlPr.Append("End")
-                sqlPr.Append("If @FromDate <> @WorkingDate")
+                sqlPr.Append("End ")
+                sqlPr.Append("If @FromDate <> @WorkingDate ")
                 sqlPr.Append("Begin")
                 sqlPr.Append(" set @strSql  =  @strSql +  'select a.acno as macno, a.branchcode, b.alphacode as mactype, c.customernumber, ")
                 sqlPr.Append(" c.name,a.periodmonth,a.perioddays,a.depositamount,a.interestrate,a.maturityamount, ")
@@ -185,22 +190,22 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append(" and IsNull(a.status,0)=' + cast(@ReportType as varchar) + @dtCriteria + '")
                 sqlPr.Append(" and a.Acno BetWeen ' + cast(@FromAcNo as varchar) + ' and ' + cast(@ToAcNo as varchar) + ' ")
                 sqlPr.Append(" and a.DepositNumber Between ' + cast(@FromDepNo as varchar) + ' and ' +  cast(@ToDepNo as varchar) + '")
-                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' + @CrDr")
-                sqlPr.Append("End")
+                sqlPr.Append(" and b.basetype=6 and mt.Crdr = ' + @CrDr ")
+                sqlPr.Append("End ")
                 sqlPr.Append("if @TOBranchCode <> 9999 ")
-                sqlPr.Append("Begin")
+                sqlPr.Append("Begin ")
                 ' str(x,4) right-pads to width 4, so branch 12 becomes '  12'.
                 sqlPr.Append("set @strSql = @strSql + ' and a.branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ''")
-                sqlPr.Append("End")
+                sqlPr.Append("End ")
                 sqlPr.Append("set @strSql = @strSql + ' order by a.BranchCode,a.acno '")
-                sqlPr.Append("Execute SP_ExecuteSQL @strSql")
-                sqlPr.Append("End")
+                sqlPr.Append("Execute SP_ExecuteSQL @strSql ")
+                sqlPr.Append("End ")
                 sqlPr.Append("SET NOCOUNT OFF;")
                 ' The procedure returns 1 on success. The CATCH block re-raises the original
                 ' message, severity and state, then returns 0.
-                sqlPr.Append("Return 1")
-                sqlPr.Append("End Try")
-                sqlPr.Append("BEGIN CATCH")
+                sqlPr.Append("Return 1 ")
+                sqlPr.Append("End Try ")
+                sqlPr.Append("BEGIN CATCH ")
                 sqlPr.Append("DECLARE @ErrorMessage NVARCHAR(4000);")
                 sqlPr.Append("DECLARE @ErrorSeverity INT;")
                 sqlPr.Append("DECLARE @ErrorState INT;")
@@ -210,7 +215,7 @@ Partial Public Class dExceptionalProcedure
                 sqlPr.Append("@ErrorSeverity = ERROR_SEVERITY(),")
                 sqlPr.Append("@ErrorState = ERROR_STATE();")
                 sqlPr.Append("RAISERROR(@ErrorMessage,@ErrorSeverity,@ErrorState)")
-                sqlPr.Append("Return 0")
+                sqlPr.Append("Return 0 ")
                 sqlPr.Append("END CATCH")
             End If
 
@@ -297,7 +302,7 @@ Partial Public Class dExceptionalProcedure
                  & " 							 Where c.Code = ac.CustomerNumber And at.code = ac.Actype And m.acno = ac.acno And " & vbCrLf _
                  & " 							 ac.Operator = op.Code And  ac.CurrencyCode  = at.CurrencyCode and   " & vbCrLf _
                  & " 							 ac.supervisor = sp.code and c.minor = 1 and (dateadd(year,18,birthdate) between ''' + convert(varchar(10),@workingDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + ''' " & vbCrLf _
-                 & " 							 or dateadd(day,-1,dateadd(year,18,birthdate))  between ''' + convert(varchar(10),@workingDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + ''' )'  and datediff(year,birthdate,openingdate)<=18 " & vbCrLf _
+                 & " 							 or dateadd(day,-1,dateadd(year,18,birthdate))  between ''' + convert(varchar(10),@workingDate,101) + ''' and ''' + convert(varchar(10),@ToDate,101) + ''' )  and datediff(year,birthdate,openingdate)<=18 ' " & vbCrLf _
                  & " 					if @TOBranchCode <> 9999  " & vbCrLf _
                  & " 						Begin " & vbCrLf _
                  & " 							set @strSql = @strSql + ' and ac.branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf _
