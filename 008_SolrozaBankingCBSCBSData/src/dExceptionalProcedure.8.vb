@@ -312,8 +312,8 @@ Partial Public Class dExceptionalProcedure
                         "  as OPR,sp.alphacode as SPR,  c.CLearBalance,at.AlphaCode,at.currencyCode  " & _
                         " from customer a,accounts b,users op,users sp,accountMaster c,AccountType at  " & _
                         "  Where a.Code = b.CustomerNumber and at.code = b.Actype and   " & _
-                        " at.CurrencyCode = b.CurrencyCode And a.CorrectionSpr = op.Code And   " & _
-                        " a.CorrectionOpr = sp.Code and b.acno=c.acno  and a.isnpa=1 and  " & _
+                        " at.CurrencyCode = b.CurrencyCode And a.CorrectionOpr = op.Code And   " & _
+                        " a.CorrectionSpr = sp.Code and b.acno=c.acno  and a.isnpa=1 and  " & _
                         " nvl(b.status,0)<>9 and a.npadate=''' || TO_CHAR(P_WORKINGDATE, 'dd-MON-yyyy') || ''' '; " & _
                         "  If P_TOBranchCode <> 9999 Then " & _
                         " v_strSql  :=  v_strSql || ' and a.branchcode between ' || P_BranchCode || ' and  ' || P_TOBranchCode || ' '; " & _
@@ -350,8 +350,8 @@ Partial Public Class dExceptionalProcedure
                 " 					as OPR,sp.alphacode as SPR,  c.CLearBalance,at.AlphaCode,at.currencyCode  " & vbCrLf & _
                 " 					from customer a,accounts b,users op,users sp,accountMaster c,AccountType at  " & vbCrLf & _
                 " 					Where a.Code = b.CustomerNumber and at.code = b.Actype and  " & vbCrLf & _
-                " 					at.CurrencyCode = b.CurrencyCode And a.CorrectionSpr = op.Code And  " & vbCrLf & _
-                " 					a.CorrectionOpr = sp.Code and b.acno=c.acno  and a.isnpa=1 and " & vbCrLf & _
+                " 					at.CurrencyCode = b.CurrencyCode And a.CorrectionOpr = op.Code And  " & vbCrLf & _
+                " 					a.CorrectionSpr = sp.Code and b.acno=c.acno  and a.isnpa=1 and " & vbCrLf & _
                 " 					IsNull(b.status,0)<>9 and a.npadate=''' + convert(varchar(10),@WORKINGDATE,101) + ''' ' " & vbCrLf & _
                 " 						if @TOBranchCode <> 9999  " & vbCrLf & _
                 " 						Begin " & vbCrLf & _
