@@ -175,7 +175,12 @@ Partial Public Class dExceptionalProcedure
                     " " & vbTab & vbTab & "set @strSql  = ' select a.customernumber,a.acno,a.name,0 as Photo,0 as sign,u1.alphacode as opr, " & vbCrLf & _
                     " " & vbTab & vbTab & vbTab & "u2.alphacode as spr Into ' + @TableName + ' from accounts a,users u1,users u2  " & vbCrLf & _
                     " " & vbTab & "         where a.openingdate=''' + convert(varchar(10),@TrnDate,101) + ''' and a.operator=u1.code  " & vbCrLf & _
-                    " " & vbTab & "         and a.supervisor=u2.code and IsNull(a.status,0)<>9 Union  " & vbCrLf & _
+                    " " & vbTab & "         and a.supervisor=u2.code and IsNull(a.status,0)<>9 ' " & vbCrLf & _
+                    "    if @TOBranchCode <> 9999   " & vbCrLf & _
+                    "     Begin " & vbCrLf & _
+                    "         set @strSql = @strSql + ' and a.branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
+                    "     end " & vbCrLf & _
+                    " " & vbTab & "         set @strSql = @strSql + ' Union  " & vbCrLf & _
                     " " & vbTab & "         select c.code as customernumber,0 as acno,C.name,0 as Photo,0 as sign,u1.alphacode as opr,u2.alphacode as spr  " & vbCrLf & _
                     " " & vbTab & "         from customer c,users u1,users u2 where c.opendate =''' + convert(varchar(10),@TrnDate,101) + '''  " & vbCrLf & _
                     " " & vbTab & "         and c.operator=u1.code and c.supervisor=u2.code and IsNull(c.status,0)<>9 and c.code  " & vbCrLf & _
@@ -388,8 +393,8 @@ Partial Public Class dExceptionalProcedure
                 " v_strsql := v_strsql || '  ' || p_CondParam || ' '; " & _
                 " IF p_TOBranchCode <> 9999 THEN  " & _
                 " v_strsql := v_strsql || ' and A.branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' '; " & _
-                " v_strsql := v_strsql || ' ORDER BY A.branchcode,i.AcNo, i.limitno  '; " & _
                 "END IF; " & _
+                " v_strsql := v_strsql || ' ORDER BY A.branchcode,i.AcNo, i.limitno  '; " & _
                 " open io_CV1 for v_strsql using p_LangID, p_LangID; " & _
                 " END; " & _
                 " " & _
