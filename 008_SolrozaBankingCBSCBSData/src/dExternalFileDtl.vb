@@ -75,7 +75,7 @@ Public Class dExternalFileDtl
     Public Function GetRSUnAutho(ByVal pExtFileHdrAuto As Integer, ByVal pBranchCode As Integer) As DataTable
         Dim stSql As String
         Try
-            stSql = dbHelper.GetSelectQuery(TableName) & " where ExtFileHdrAuto=" & pExtFileHdrAuto & " And " _
+            stSql = dbHelper.GetSelectQuery(TableName) & " where BranchCode=" & pBranchCode & " And ExtFileHdrAuto=" & pExtFileHdrAuto & " And " _
                 & GetIsNullForSQL() & "(Authorised,0) <> 1 And " & GetIsNullForSQL() & "(Status,0) <> 9 "
             Return OpenDataTable(stSql, TableName, True)
 
