@@ -111,15 +111,18 @@ Public Class dFDInterestRate
                 vMaturityDate = DateAdd(DateInterval.Day, CType(iDays, Double), vDepDate)
                 vMaturityDate = DateAdd(DateInterval.Month, CType(iMonth, Double), vMaturityDate)
                 Dim oRow As DataRow
+                Dim oRate As DataRow = dt.Rows(0)
                 For Each oRow In dt.Rows
                     ' A row whose Operator is "=" covers amounts strictly below UpToLimit. Any
                     ' other value, including null, also covers an amount equal to the limit.
                     If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
                         If crDepAmt < oRow.Item("UpToLimit") Then
+                            oRate = oRow
                             Exit For
                         End If
                     Else
                         If crDepAmt <= oRow.Item("UpToLimit") Then
+                            oRate = oRow
                             Exit For
                         End If
                     End If
@@ -142,20 +145,20 @@ Public Class dFDInterestRate
                                 If pblnGetPrematureRate = False Then
                                     ' A slot's term is its days plus its months counted as 30 days
                                     ' each. Null parts count as 0, so an empty slot has term 0.
-                                    iDaysMonths1 = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex)), 0, dt.Rows(0).Item(iDayIndex)) + (IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 1)), 0, dt.Rows(0).Item(iDayIndex + 1)) * 30), Integer)
+                                    iDaysMonths1 = CType(IIf(IsDBNull(oRate.Item(iDayIndex)), 0, oRate.Item(iDayIndex)) + (IIf(IsDBNull(oRate.Item(iDayIndex + 1)), 0, oRate.Item(iDayIndex + 1)) * 30), Integer)
                                     ' With "=" the slot covers terms up to and including its own
                                     ' length. With any other operator it covers only strictly
                                     ' shorter terms.
-                                    If (IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 2)), "", dt.Rows(0).Item(iDayIndex + 2)) = "=") Then
+                                    If (IIf(IsDBNull(oRate.Item(iDayIndex + 2)), "", oRate.Item(iDayIndex + 2)) = "=") Then
                                         If iDaysMonths > iDaysMonths1 Then
                                             Continue For
                                         Else
-                                            GetInterestRate = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 3)), 0, dt.Rows(0).Item(iDayIndex + 3)), Decimal)
+                                            GetInterestRate = CType(IIf(IsDBNull(oRate.Item(iDayIndex + 3)), 0, oRate.Item(iDayIndex + 3)), Decimal)
                                             Exit Function
                                         End If
                                     Else
                                         If iDaysMonths < iDaysMonths1 Then
-                                            GetInterestRate = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 3)), 0, dt.Rows(0).Item(iDayIndex + 3)), Decimal)
+                                            GetInterestRate = CType(IIf(IsDBNull(oRate.Item(iDayIndex + 3)), 0, oRate.Item(iDayIndex + 3)), Decimal)
                                             Exit Function
                                         End If
                                     End If
@@ -172,15 +175,15 @@ Public Class dFDInterestRate
                         ' values are read.
                         iDayIndex = ((iLoopIndex - 1) * 5) + 7
                         If pblnGetPrematureRate = False Then
-                            If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex)), 0, dt.Rows(0).Item(iDayIndex)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 1)), 0, dt.Rows(0).Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 2)), "", dt.Rows(0).Item(iDayIndex + 2)), String)) Then
-                                GetInterestRate = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 3)), 0, dt.Rows(0).Item(iDayIndex + 3)), Decimal)
+                            If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(oRate.Item(iDayIndex)), 0, oRate.Item(iDayIndex)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 1)), 0, oRate.Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 2)), "", oRate.Item(iDayIndex + 2)), String)) Then
+                                GetInterestRate = CType(IIf(IsDBNull(oRate.Item(iDayIndex + 3)), 0, oRate.Item(iDayIndex + 3)), Decimal)
                                 Exit For
                             End If
                         Else
                             ' Premature closure uses the same term matching but reads the fifth
                             ' column of the slot.
-                            If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex)), 0, dt.Rows(0).Item(iDayIndex)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 1)), 0, dt.Rows(0).Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 2)), "", dt.Rows(0).Item(iDayIndex + 2)), String)) Then
-                                GetInterestRate = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 4)), 0, dt.Rows(0).Item(iDayIndex + 4)), Decimal)
+                            If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(oRate.Item(iDayIndex)), 0, oRate.Item(iDayIndex)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 1)), 0, oRate.Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 2)), "", oRate.Item(iDayIndex + 2)), String)) Then
+                                GetInterestRate = CType(IIf(IsDBNull(oRate.Item(iDayIndex + 4)), 0, oRate.Item(iDayIndex + 4)), Decimal)
                                 Exit For
                             End If
                         End If
@@ -222,13 +225,16 @@ Public Class dFDInterestRate
             sSql = dbHelper.GetSelectQuery("fdinterestrate") & " where patternnumber=" & iPattern & " and '" & vDepDate.ToString(SQLDATEFORMAT, usCulture) & "'>=effectivedate and '" & vDepDate.ToString(SQLDATEFORMAT, usCulture) & "'<=expirydate"
             dt = OpenDataTable(sSql, dt, TableName)
             Dim oRow As DataRow
+            Dim oRate As DataRow = dt.Rows(0)
             For Each oRow In dt.Rows
                 If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
                     If vCurDepAmt < oRow.Item("UpToLimit") Then
+                        oRate = oRow
                         Exit For
                     End If
                 Else
                     If vCurDepAmt <= oRow.Item("UpToLimit") Then
+                        oRate = oRow
                         Exit For
                     End If
                 End If
@@ -237,11 +243,11 @@ Public Class dFDInterestRate
             fRate = 0
             ' Keeps the highest non-null RegularRate1..12. The result is 0 when all are null.
             For iLoopIndex = 1 To 12
-                If IsDBNull(dt.Rows(0).Item(sPrefix & iLoopIndex)) Then
+                If IsDBNull(oRate.Item(sPrefix & iLoopIndex)) Then
                     Continue For
                 End If
-                If fRate < dt.Rows(0).Item(sPrefix & iLoopIndex) Then
-                    fRate = dt.Rows(0).Item(sPrefix & iLoopIndex)
+                If fRate < oRate.Item(sPrefix & iLoopIndex) Then
+                    fRate = oRate.Item(sPrefix & iLoopIndex)
                 End If
             Next iLoopIndex
             GetMaxRateForOpenEndedFD = fRate
@@ -267,23 +273,27 @@ Public Class dFDInterestRate
             vMaturityDate = DateAdd(DateInterval.Day, CType(iDays, Double), vDepDate)
             vMaturityDate = DateAdd(DateInterval.Month, CType(iMonth, Double), vMaturityDate)
             Dim oRow As DataRow
+            Dim oRate As DataRow = Nothing
             For Each oRow In dt.Rows
                 If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
                     If crDepAmt < oRow.Item("UpToLimit") Then
+                        oRate = oRow
                         Exit For
                     End If
                 Else
                     If crDepAmt <= oRow.Item("UpToLimit") Then
+                        oRate = oRow
                         Exit For
                     End If
                 End If
             Next
             ' With no rows or no matching slot, the result stays at the 0 set above.
             If dt.Rows.Count <> 0 Then
+                If oRate Is Nothing Then oRate = dt.Rows(0)
                 For iLoopCnt = 1 To 12
                     iDayIndex = ((iLoopCnt - 1) * 5) + 7
-                    If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex)), 0, dt.Rows(0).Item(iDayIndex)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 1)), 0, dt.Rows(0).Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 2)), "", dt.Rows(0).Item(iDayIndex + 2)), String)) Then
-                        GetFloatIntRate = CType(IIf(IsDBNull(dt.Rows(0).Item(iDayIndex + 3)), 0, dt.Rows(0).Item(iDayIndex + 3)), Single)
+                    If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(oRate.Item(iDayIndex)), 0, oRate.Item(iDayIndex)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 1)), 0, oRate.Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 2)), "", oRate.Item(iDayIndex + 2)), String)) Then
+                        GetFloatIntRate = CType(IIf(IsDBNull(oRate.Item(iDayIndex + 3)), 0, oRate.Item(iDayIndex + 3)), Single)
                         Exit For
                     End If
                 Next iLoopCnt
@@ -334,8 +344,8 @@ Public Class dFDInterestRate
             sSql = "select fd.patternnumber,p.descr from fdinterestrate fd,fdratepattern p where p.code=fd.patternnumber and fd.expirydate>='" & dWorkingDt.ToString(SQLDATEFORMAT, usCulture) & "'"
             Return OpenDataTable(sSql, TableName)
         Catch ex As Exception
-            ' Any failure yields Nothing instead of an error.
-            Return Nothing
+            ' Any failure is rethrown through LANVOVEXError.
+            Throw LANVOVEXError(ex, "GetCurrentPatternList", gModuleName)
         End Try
     End Function
     Public Function GetRateListByAuto(ByVal lngAutoNo As Integer) As DataTable
@@ -351,7 +361,7 @@ Public Class dFDInterestRate
         Dim dt As DataTable = Nothing
         Dim sSql As String
         Try
-            sSql = dbHelper.GetSelectQuery(TableName) & " WHERE PatternNumber=" & pPatternNo & " AND ExpiryDate > '" & CDate(pWorkingDate).ToString(SQLDATEFORMAT) & "'"
+            sSql = dbHelper.GetSelectQuery(TableName) & " WHERE PatternNumber=" & pPatternNo & " AND ExpiryDate > '" & CDate(pWorkingDate).ToString(SQLDATEFORMAT, usCulture) & "'"
             dt = OpenDataTable(sSql, TableName)
             Return dt
         Catch ex As Exception
@@ -367,7 +377,7 @@ Public Class dFDInterestRate
         Try
             sSql = ""
             Cult = System.Threading.Thread.CurrentThread.CurrentUICulture
-            sLang = Cult.TextInfo.CultureName
+            sLang = Cult.TextInfo.CultureName.ToUpperInvariant()
             ' Any other database type leaves sSql empty.
             If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 ' Description comes from the FDRatePattern row in the UI culture's language and
