@@ -452,6 +452,11 @@ Public Class dFDODActivationTable
                             " where f.acno = l.acno And f.limitno = l.limitnumber" & _
                             " And f.acno = " & pAcNo & _
                             " and l.limitnumber = " & mLimitNo & _
+                            " And limiteffectivedate > '" & GetDateStringForSQL(mEffectDate, False) & "')" & _
+                    " where exists (Select 1 from limitaccount l " & _
+                            " where f.acno = l.acno And f.limitno = l.limitnumber" & _
+                            " And f.acno = " & pAcNo & _
+                            " and l.limitnumber = " & mLimitNo & _
                             " And limiteffectivedate > '" & GetDateStringForSQL(mEffectDate, False) & "')"
 
             Else
@@ -472,6 +477,7 @@ Public Class dFDODActivationTable
             ' This must run after the date update, because ratemasternew selects activations by
             ' activationdate >= mEffectDate, and that now includes the rows just moved back.
             ratemasternew(pAcNo, mEffectDate, mLimitNo)
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetFDODQuery", gModuleName, True)
@@ -748,6 +754,7 @@ Public Class dFDODActivationTable
             Next
 
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "ratemasternew", gModuleName, True)
         End Try
 
     End Sub
