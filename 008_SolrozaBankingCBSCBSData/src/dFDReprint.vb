@@ -68,7 +68,7 @@ Public Class dFDReprint
             ' A pAcno of 0 means all accounts.
             If IsDBNull(pAcno) Or pAcno = 0 Then
             Else
-                Sql = Sql & " and AcNo = " & pAcno
+                Sql = Sql & " and a.AcNo = " & pAcno
             End If
 
             dtList = OpenDataTable(Sql, dtList, TableName, True)
@@ -139,7 +139,7 @@ Public Class dFDReprint
             Sql = "Select a.*,b.Name from FDReprint a,Accounts b,DepositMaster d" _
                    & " where  a.status = 1 and a.acno = b.acno" _
                    & " and d.acno=a.acno and d.depositnumber=a.depositno " _
-                   & " and isnull(d.status,0)<>9" _
+                   & " and " & GetIsNullForSQL() & "(d.status,0)<>9" _
                    & " and a.TransactionCode = " & plngBrCode _
                    & " and d.dateofdeposit ='" & GetDateStringForSQL(dtDateofDeposit, False) _
                    & "' and (d.fdrprinted is null or d.fdrprinted=0) "
