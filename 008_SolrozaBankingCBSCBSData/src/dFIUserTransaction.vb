@@ -272,9 +272,9 @@ LBL_InsertTrans:
                 pobjDB.dlyTrnType = 3
                 pobjDB.dlyFundsTrf = 0
 
-                If CrDr = 1 Then
+                If CrDr < 4 Then
                     pobjDB.dlyCrDr = 3
-                ElseIf CrDr = 4 Then
+                Else
                     pobjDB.dlyCrDr = 6
                 End If
                 pobjDB.dlyParticulars = Particulars & "  Transaction Taken From " & pobjDB.dlyTransactionCode
@@ -434,7 +434,7 @@ LBL_InsertTrans:
                 objdTrnFinInc.TDBatchNumber = lintTDBatchNumber
                 objdTrnFinInc.ScrollId = lintScrollId
                 objdTrnFinInc.TrnDate = TrnDate
-                objdTrnNetClub.EntryTime = Now
+                objdTrnFinInc.EntryTime = Now
                 objdTrnFinInc.InsertUpdate(MyConn, objBeginTrnObj)
 
             End If
