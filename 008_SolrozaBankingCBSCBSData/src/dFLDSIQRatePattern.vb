@@ -120,7 +120,7 @@ Public Class dFLDSIQRatePattern
             Else
                 If DBType = iCBSEnum.DataBaseTypeEnum.Oracle Then
                     sSql = " select remarks as description,to_char(FLDSIQrate,'9999999999.00') as FLDSIQrate, to_char(createdate,'DD/MM/YYYY') as createdate,to_char(startingdate,'DD/MM/YYYY') as startingdate, " & _
-                        "to_char(endingdate,'DD/MM/YYYY') as endingdate, to_char(minrate,9999999999.00) as minrate,to_char(maxrate,'9999999999.00') as maxrate, u.alphacode,remarks,pl.FLDSIQType,pl.operator," & _
+                        "to_char(endingdate,'DD/MM/YYYY') as endingdate, to_char(minrate,'9999999999.00') as minrate,to_char(maxrate,'9999999999.00') as maxrate, u.alphacode,remarks,pl.FLDSIQType,pl.operator," & _
                         "pl.FLDSIQBaseType," & _
                         " case pl.FLDSIQBaseType when 0 then 'Limit Rate' when 1 then 'Doc. Rate'  when 2 then 'Security Rate' when 3 then 'Insurance Rate' when 4 then 'QIS Rate'  else '' end as Descr , pl.Authorised " & _
                         " from FLDSIQRatePattern pl, users u   where u.code=pl.operator and  pl.authorised=1 " & _
@@ -253,7 +253,7 @@ Public Class dFLDSIQRatePattern
                 ssql = sQuery
             End If
 
-            GetAllRecordForPatternNo = OpenDataTable(ssql, TableName)
+            GetAllRecordForPatternNo = OpenDataTable(ssql, dt, TableName)
 
         Catch exp As Exception
             Throw LANVOVEXError(exp, "GetAllRecordForPatternNo", gModuleName)
