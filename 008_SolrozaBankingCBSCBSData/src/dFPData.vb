@@ -108,7 +108,8 @@ Public Class dFPData
             ' Values are positional, so their order must match the column order of
             ' TransWithDeviceAccessLog. Single quotes are doubled in the two text fields. The time
             ' is joined without zero padding, e.g. 9:05:03 is written as 9:5:3.
-            sSql.Append("'" & Replace(transBy, "'", "''") & "'," & branchCode & "," & custNo & "," & acNo & ",'" & Replace(transFor, "'", "''") & "'," & opr & ",'" & GetDateStringForSQL(Now.Date, False) & " " & Now.Hour & ":" & Now.Minute & ":" & Now.Second & "'," & nodeId & ")")
+            Dim dtNow As Date = Now
+            sSql.Append("'" & Replace(transBy, "'", "''") & "'," & branchCode & "," & custNo & "," & acNo & ",'" & Replace(transFor, "'", "''") & "'," & opr & ",'" & GetDateStringForSQL(dtNow.Date, False) & " " & dtNow.Hour & ":" & dtNow.Minute & ":" & dtNow.Second & "'," & nodeId & ")")
             Return ExecuteQuery(sSql.ToString(), True, 180)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "TransWithDeviceAccessLog", gModuleName, True)
