@@ -84,7 +84,7 @@ Public Class dFPDataMapping
         Try
             Dim cSQL As String = " Select a.AcNo, a.Name,a.CustomerNumber, a.AcType, a.BaseType " & _
             " from accounts a" & _
-            " inner join FPDataMapping FM on FM.CustNo = a.customernumber or a.acno =fm.acno and isnull(fm.status,0)=0 " & _
+            " inner join FPDataMapping FM on (FM.CustNo = a.customernumber or a.acno =fm.acno) and isnull(fm.status,0)=0 " & _
             " where FM.FPDataBatchId=" & FPDataBatchId
             Return OpenDataTable(cSQL, TableName, True)
         Catch ex As Exception
@@ -165,7 +165,7 @@ Public Class dFPDataMapping
                 sSQL += "insert into fpdellog(batchid,operator,entrytime,entrynode,authorised,supervisor,authonode,authoriseddatetime,status) values "
                 sSQL += "(" & batchId & "," & mOperator & ",getdate()," & terminalId & ",1," & mOperator & "," & terminalId & ",getdate(),0);"
             End If
-            ExecuteQuery(sSQL, True, 180)
+            Return ExecuteQuery(sSQL, True, 180)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpMappedCustomer", gModuleName, True)
         End Try
