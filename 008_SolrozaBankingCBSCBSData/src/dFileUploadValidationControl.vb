@@ -107,7 +107,8 @@ Public Class dFileUploadValidationControl
                 If IsExtensionCheckingFailed = True Then
                     IsExtensionCheckingFailed = True
                     pResutCode = EnumClass.FileControlResultCode.ExtensionChangeFound
-
+                    File.Delete(strArchivePath)
+                    IsDeleted = True
                     InsertFileControlHistory(pFileName, FileHash, pProcessType, strArchivePath, pPassingLevel, pUserId, pIpAddress, pAppServerName, pResutCode, pRefNo)
                     Return False
                 Else
@@ -119,6 +120,8 @@ Public Class dFileUploadValidationControl
                 If pPostedFile.Length > Val(ValidSize) * 1024 Then
                     IsSizeCheckingFailed = True
                     pResutCode = EnumClass.FileControlResultCode.SizeExceddFound
+                    File.Delete(strArchivePath)
+                    IsDeleted = True
                     InsertFileControlHistory(pFileName, FileHash, pProcessType, strArchivePath, pPassingLevel, pUserId, pIpAddress, pAppServerName, pResutCode, pRefNo)
                     Return False
                 Else
@@ -197,7 +200,7 @@ Public Class dFileUploadValidationControl
         End Try
     End Function
     Private Function VirusFound(ByVal pFileName As String, ByRef pResultCode As EnumClass.FileControlResultCode) As Boolean
-        Dim reader As StreamReader = Nothing
+        Dim reader As TextReader = Nothing
         Dim myProcess As New Diagnostics.Process
         Dim strFilePath As String = "C:\Program Files\McAfee\VirusScan Enterprise\csscan.exe"
         Try
@@ -214,7 +217,7 @@ Public Class dFileUploadValidationControl
             myProcess.StartInfo.Arguments = """" & pFileName & """"
             myProcess.Start()
 
-            reader = myProcess.StandardOutput
+            reader = New StringReader(myProcess.StandardOutput.ReadToEnd())
             myProcess.WaitForExit()
 
             Dim resultLine As String
@@ -238,6 +241,7 @@ Public Class dFileUploadValidationControl
         Catch ex As Exception
             Throw LANVOVEXError(ex, "VirusFound", gModuleName, True)
         Finally
+            myProcess.Dispose()
             myProcess = Nothing
             If Not reader Is Nothing Then
                 reader.Dispose()
