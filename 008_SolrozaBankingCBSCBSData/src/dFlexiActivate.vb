@@ -14,7 +14,7 @@ Public Class dFlexiActivate
         Dim sSql As String = ""
         Try
             If sQuery.Trim() = "" Then
-                sSql = "Select *  from accountmaster a left outer join Users b on  a.flexioperator = b.code"
+                sSql = "Select *  from accountmaster a left outer join Users b on  a.flexioperator = b.code where a.acno = " & pAcno
             Else
                 sSql = sQuery
             End If
