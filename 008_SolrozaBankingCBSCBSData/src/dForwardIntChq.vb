@@ -43,7 +43,7 @@ Public Class dForwardIntChq
                                                        "DepositNo =  " & pDepositNo
             ' With no date, every cheque of the deposit is listed. Otherwise only cheques dated on
             ' or after it are listed.
-            If IsNothing(pFwdSinceDate) Or IsNothing(pFwdSinceDate) Then
+            If IsNothing(pFwdSinceDate) OrElse IsDBNull(pFwdSinceDate) Then
                 'No Extra  Condition 
             Else
                 'IF Fwd Date <> Nothing then there is a From Date  Condition 
