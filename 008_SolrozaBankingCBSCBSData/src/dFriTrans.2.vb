@@ -174,8 +174,8 @@ Partial Public Class dFriTrans
                 ' non-status-8 row realised today, plus status 8 rows realised today that were
                 ' issued on an earlier day.
                 sql = " select branchcode,nvl((select sum(goodsvalue) from obc where o.branchcode = branchcode and obcdate = '" & GetDateStringForSQL(WorkingDate, False) & "' and nvl(status, 0) <> 8 and isrealised = 0), 0) amtiss," _
-                    & "nvl((select sum(goodsvalue) from obc where o.branchcode = branchcode and realisedate = '" & GetDateStringForSQL(WorkingDate, False) & "' and nvl(status, 0) <> 8) + " _
-                    & "(select sum(goodsvalue) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and obcdate <> realisedate and nvl(status, 0) = 8), 0) amtrel , "
+                    & "nvl((select nvl(sum(goodsvalue), 0) from obc where o.branchcode = branchcode and realisedate = '" & GetDateStringForSQL(WorkingDate, False) & "' and nvl(status, 0) <> 8) + " _
+                    & "(select nvl(sum(goodsvalue), 0) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and obcdate <> realisedate and nvl(status, 0) = 8), 0) amtrel , "
 
                 ' A row counts as purchased or discounted today when either purchasedate or
                 ' discountdate equals the working date. A row with both dates today is still
@@ -209,8 +209,8 @@ Partial Public Class dFriTrans
                 ' Same rules as the Oracle query, written with isnull and the alias = expression
                 ' form.
                 sql = " select branchcode,  amtiss = isnull((select sum(goodsvalue) from obc where o.branchcode = branchcode and obcdate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and isnull(status, 0) <> 8 and isrealised = 0), 0)," _
-                   & "  amtrel = isnull((select sum(goodsvalue) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and isnull(status, 0) <> 8) " _
-                   & "          + (select sum(goodsvalue) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and obcdate <> realisedate and isnull(status, 0) = 8), 0), "
+                   & "  amtrel = isnull((select isnull(sum(goodsvalue), 0) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and isnull(status, 0) <> 8) " _
+                   & "          + (select isnull(sum(goodsvalue), 0) from obc where o.branchcode = branchcode and realisedate = '" & WorkingDate.ToString(SQLDATEFORMAT(False)) & "' and obcdate <> realisedate and isnull(status, 0) = 8), 0), "
 
                 If Left(Hyn, 2) = "WP" Then
 
