@@ -118,7 +118,7 @@ Partial Public Class dFriTrans
                                                     "and realisedate = '" + GetDateStringForSQL(WorkingDate, False) + "' and Status <> 8 and Status <> 7) + " & _
                                                     "(select nvl(sum(billamount), 0) from ibc where i.branchcode = branchcode " & _
                                                     "and realisedate = '" + GetDateStringForSQL(WorkingDate, False) + "' and ibcdate <> realisedate and (Status = 8 or Status = 7)), 0) amtrel, " & _
-                                 "nvl((select isnull(sum(billamount), 0) from ibc where i.branchcode = branchcode " & _
+                                 "nvl((select nvl(sum(billamount), 0) from ibc where i.branchcode = branchcode " & _
                                                     "and overduedate = '" + GetDateStringForSQL(WorkingDate, False) + "' and nvl(isChqCanceled,0) = 1 and nvl(isChqCanceledAuthorised,0) = 1  ), 0) " & _
                                                     " amtCanc " & _
                             " from ibc i " & _
@@ -242,7 +242,7 @@ Partial Public Class dFriTrans
             sqlStr = sqlStr & " order by at.code, am.branchcode"
             ExecuteQuery(sqlStr, True, 180)
 
-            Return OpenDataTable(sqlStr, TableName, True)
+            Return OpenDataTable("select * from " & strTableName & " order by code, branchcode", TableName, True)
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "GetLoanOverDueTable", gModuleName, True)
         End Try
