@@ -264,7 +264,8 @@ Partial Public Class dFriTrans
                      "from dailytransactions where status = 0 and authorised = 1 and type < 26 and crdr > 3 " & _
                      "and acno in (select nostroglacno from currency) group by branchcode, acno) a " & _
                      "group by a.branchcode, a.acno) t " & _
-                     "on b.branchcode = t.branchcode and b.acno = t.acno ) t where branchglpl.branchcode = t.branchcode and branchglpl.acno = t.acno) "
+                     "on b.branchcode = t.branchcode and b.acno = t.acno ) t where branchglpl.branchcode = t.branchcode and branchglpl.acno = t.acno) " & _
+                     " where acno in (select nostroglacno from currency) "
                     SaveErrorLog("UR1 >> " & sSQL)
                     ExecuteQuery(sSQL, True, EnumClass.CommandTimeOutEnum.Time_3_Min)
 
