@@ -373,11 +373,11 @@ Partial Public Class dFriTrans
                 Call SaveErrorLog("16 >>  Start Updating TrnCrossCurrency Table")
                 Call SaveErrorLog("17 >>  Total TrnCrossCurrency Records : " & rstCurrencyPurchase.Rows.Count.ToString)
 
-                ' Marks every pending cross-currency row with Status 0, including the rows just
-                ' routed and the rows skipped above.
+                ' Marks every pending cross-currency row whose Status is not 9, including the rows
+                ' just routed and the rows skipped above.
                 strQuery = "Update trncrosscurrency set ExportedInCurrPurSales = 1 " & _
                             " where " & GetIsNullForSQL() & "(ExportedInCurrPurSales,0) = 0 " & _
-                            " and " & GetIsNullForSQL() & "(Status,0) = 0 "
+                            " and " & GetIsNullForSQL() & "(Status,0) <> 9 "
                 ExecuteQuery(strQuery, True, 180)
 
 
@@ -394,13 +394,18 @@ Partial Public Class dFriTrans
                 Next
 
 
-                ' Cash conversions are marked with the same filters as cross-currency rows, plus
-                ' Paymentdone = 1.
-                strQuery = "Update trncurrencyconversion set ExportedInCurrPurSales = 1 " & _
-                            " where " & GetIsNullForSQL() & "(ExportedInCurrPurSales,0) = 0 " & _
-                            " and " & GetIsNullForSQL() & "(Status,0) = 0 " & _
-                            " and " & GetIsNullForSQL() & "(Paymentdone,0) = 1"
-                ExecuteQuery(strQuery, True, 180)
+                ' Only the cash conversions selected above (SrNo 1) are marked, matched by Auto,
+                ' BranchCode and TrnDate.
+                For iCnt = 0 To rstTrncrosscurrency.Rows.Count - 1
+                    If IIf(IsNumeric(rstTrncrosscurrency.Rows(iCnt).Item("SrNo")), rstTrncrosscurrency.Rows(iCnt).Item("SrNo"), 0) = 1 Then
+                        strQuery = "Update trncurrencyconversion set ExportedInCurrPurSales = 1 " & _
+                                    " where " & GetIsNullForSQL() & "(ExportedInCurrPurSales,0) = 0 " & _
+                                    " and Auto = " & IIf(IsNumeric(rstTrncrosscurrency.Rows(iCnt).Item("SrAuto")), rstTrncrosscurrency.Rows(iCnt).Item("SrAuto"), 0) & " " & _
+                                    " and BranchCode = " & IIf(IsNumeric(rstTrncrosscurrency.Rows(iCnt).Item("BranchCode")), rstTrncrosscurrency.Rows(iCnt).Item("BranchCode"), 0) & " " & _
+                                    " and TrnDate = '" & GetDateStringForSQL(rstTrncrosscurrency.Rows(iCnt).Item("TrnDate"), False) & "'"
+                        ExecuteQuery(strQuery, True, 180)
+                    End If
+                Next
 
                 Call SaveErrorLog("18 >>  Complete Updating TrnCrossCurrency Table")
 
