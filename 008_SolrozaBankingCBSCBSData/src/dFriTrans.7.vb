@@ -325,7 +325,7 @@ Partial Public Class dFriTrans
                 ' Oracle does not support SQL Server's UPDATE ... FROM join, so the per-account
                 ' movement is staged in a table named from the current time. The table is dropped
                 ' first in case that name already exists, and dropped again after the update.
-                Dim TmpTableName As String = "tmpFXCurr" + Now.ToString("ddMMHHMMSS")
+                Dim TmpTableName As String = "tmpFXCurr" + Now.ToString("ddMMHHmmss")
                 DropTableExist(TmpTableName, True)
                 lSql = "create table " & TmpTableName & " as " & _
                 " select b.branchcode, b.acno, openingbalance, closingbalance, nvl(t.credits,0) - nvl(t.debits,0) as bal " & _
@@ -419,9 +419,13 @@ Partial Public Class dFriTrans
     ''' </summary>
     Public Function GetRsForInterbranchTrn() As DataTable
         Try
+            Dim lLeftAcNo As String = "Left(d.AcNo, 4)"
+            If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                lLeftAcNo = "substr(d.AcNo, 1, 4)"
+            End If
             Dim lSql As String = "select distinct d.AcType,d.TransactionCode from dailytransactions d " & _
                                  "Where  d.TransactionCode <> d.branchcode" & _
-                                 " And Left(d.AcNo, 4) <> 9999  and d.crdr in (3,6) and d.status = 0 and d.authorised = 1 and d.type < 26 and  isnull(d.fritransindicator,0) < 2  "
+                                 " And " & lLeftAcNo & " <> 9999  and d.crdr in (3,6) and d.status = 0 and d.authorised = 1 and d.type < 26 and  " & GetIsNullForSQL() & "(d.fritransindicator,0) < 2  "
             Return OpenDataTable(lSql, "", True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRsForInterbranchTrn", gModuleName, True)
