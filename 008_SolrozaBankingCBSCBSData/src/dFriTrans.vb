@@ -199,8 +199,8 @@ Partial Public Class dFriTrans
                 ' time. SQL Server datediff counts day boundaries crossed. So a pay order
                 ' exactly at the limit can fall on different sides of the test depending on
                 ' the database.
-                sSQL = " select branchcode, sum(nvl(amount,0)) as total from payordertransactions where trndate-to_date('" & _
-                       GetDateStringForSQL(WorkingDate, False) & "') > " & PoLapsPeriod & " and nvl(status, 0) = 0 and amount is not null group by branchcode "
+                sSQL = " select branchcode, sum(nvl(amount,0)) as total from payordertransactions where to_date('" & _
+                       GetDateStringForSQL(WorkingDate, False) & "')-trndate > " & PoLapsPeriod & " and nvl(status, 0) = 0 and amount is not null group by branchcode "
 
 
             Else
