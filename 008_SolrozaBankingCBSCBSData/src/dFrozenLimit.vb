@@ -100,7 +100,8 @@ Public Class dFrozenLimit
         Try
             ' BETWEEN includes both end dates, so an entry frozen from the 1st to the 31st applies
             ' on both of those days.
-            Dim sSql As String = "select frozenamount from frozenlimit where acno=" & dblAcNo & " and limitno=" & intLmtNo & " and '" & GetDateStringForSQL(vWorkingdate, False) & "' between frozenfrom and frozenupto"
+            Dim sSql As String = "select frozenamount from frozenlimit where acno=" & dblAcNo & " and limitno=" & intLmtNo & " and '" & GetDateStringForSQL(vWorkingdate, False) & "' between frozenfrom and frozenupto" &
+                " and " & GetIsNullForSQL() & "(status,0)<>9"
             dt = OpenDataTable(sSql, TableName, True)
 
             If dt.Rows.Count <> 0 Then
