@@ -44,7 +44,7 @@ Public Class dGLPLPassingLevels
             strSQL = "SELECT LevelDesc.Code As LevelCode,LevelDesc.Descr AS Name," & _
             dbHelper.GetFieldNames(TableName, "a") & " FROM GLPLPassingLevels a " & _
             "RIGHT OUTER JOIN " & GetSubQueryForLang("LevelDesc", strLang) & _
-            "  ON a.Code=LevelDesc.Code AND a.acno={0} AND UPPER(a.CurrencyCode)='{1}' ORDER BY a.Code"
+            "  ON a.Code=LevelDesc.Code AND a.acno={0} AND UPPER(a.CurrencyCode)='{1}' ORDER BY LevelDesc.Code"
             strSQL = String.Format(strSQL, pAcNo, pCurrencyCode.ToUpper.Replace("'", "''"))
             Return OpenDataTable(strSQL, TableName)
         Catch ex As Exception
@@ -79,7 +79,7 @@ Public Class dGLPLPassingLevels
             ' account and currency is read.
             strSQL = "SELECT a." & str & " FROM GLPLPassingLevels a " & _
                     " inner join Users u  on u.PassingLevel=a.Code " & _
-                    " where u.code=" & pOperatorId & " and a.AcNo=" & pAcNo & " and a.currencycode='" & Replace(pCurrency, "'", "''") & "'"
+                    " where u.code=" & pOperatorId & " and a.AcNo=" & pAcNo & " and UPPER(a.currencycode)='" & Replace(UCase(Trim(pCurrency)), "'", "''") & "'"
             obj = ExecuteScalar(strSQL)
             ' With no matching row, ExecuteScalar yields Nothing, which Val reads as 0.
             Return CDec(Val(obj))
