@@ -40,9 +40,13 @@ Partial Public Class dGLStatisticRep
                 .CommandText = "DELETE FROM RPTGLSTMANUAL WHERE REPNO=? AND REPDATE=?"
                 .Parameters.Clear()
                 .Parameters.AddWithValue("?", mReportNo)
-                .Parameters.AddWithValue("?", VB.Format(mrepDate1, "YYYYMMDD"))
+                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
                 Me.ExecuteCommand(mCmdSTMAPDET, False)
                 .Parameters.Clear()
+                .Parameters.AddWithValue("?", mReportNo)
+                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
+                .Parameters.AddWithValue("?", "")
+                .Parameters.AddWithValue("?", 0.0)
             End With
             With msFlexEntry
 
@@ -51,7 +55,7 @@ Partial Public Class dGLStatisticRep
                         If Trim(.TextMatrix(I, AmtColNo)) <> "" Then
                             mCmdSTMAPDET.CommandText = "INSERT INTO RPTGLSTMANUAL VALUES(?,?,?,?)"
                             mCmdSTMAPDET.Parameters(0).Value = mReportNo
-                            mCmdSTMAPDET.Parameters(1).Value = VB.Format(mrepDate1, "YYYYMMDD")
+                            mCmdSTMAPDET.Parameters(1).Value = VB.Format(CDate(mrepDate1), "yyyyMMdd")
                             mCmdSTMAPDET.Parameters(2).Value = .TextMatrix(I, 1)
                             mCmdSTMAPDET.Parameters(3).Value = Val(Trim(.TextMatrix(I, AmtColNo)))
                             Me.ExecuteCommand(mCmdSTMAPDET, False)
@@ -119,8 +123,8 @@ Partial Public Class dGLStatisticRep
             TBAMT = 0
             With RsTbaAcc
                 For Each RsTbaAccRow In .Rows
-                    If RsTbaAccRow.Item("AcNos").Value & "" <> "" Then
-                        AcNos = Split(RsTbaAccRow.Item("AcNos").Value & "", ",")
+                    If RsTbaAccRow.Item("AcNos") & "" <> "" Then
+                        AcNos = Split(RsTbaAccRow.Item("AcNos") & "", ",")
                         ACTYPE01 = ""
                         ACTYPE02 = ""
                         For I = 0 To UBound(AcNos)
@@ -165,10 +169,10 @@ Partial Public Class dGLStatisticRep
                         mCmdSTATMAPDET.CommandText = strSQL
 
                         rsTBAMT = Me.OpenDataTable(strSQL, TableName, True)
-                        If RsTbaAccRow.Item("BALCRDR").Value = "D" Then
-                            TBAMT = TBAMT - (Val(rsTBAMT.Rows(0).Item("Amount").Value & "") * Val(RsTbaAccRow.Item("aCPERCN").Value & "")) / 100
+                        If RsTbaAccRow.Item("BALCRDR") & "" = "D" Then
+                            TBAMT = TBAMT - (Val(rsTBAMT.Rows(0).Item("Amount") & "") * Val(RsTbaAccRow.Item("aCPERCN") & "")) / 100
                         Else
-                            TBAMT = TBAMT + (Val(rsTBAMT.Rows(0).Item("Amount").Value & "") * Val(RsTbaAccRow.Item("aCPERCN").Value & "")) / 100
+                            TBAMT = TBAMT + (Val(rsTBAMT.Rows(0).Item("Amount") & "") * Val(RsTbaAccRow.Item("aCPERCN") & "")) / 100
                         End If
                     End If
                 Next
@@ -191,21 +195,24 @@ Partial Public Class dGLStatisticRep
                 strDtArr = Split(strDtArr2, ",")
                 .CommandType = CommandType.Text
                 .CommandText = "DELETE FROM RPTGLSTATISTIC WHERE REPNO=?"
-                .Parameters(0).Value = mReportNo
+                .Parameters.AddWithValue("?", mReportNo)
                 Me.ExecuteCommand(mCmdSTM, False)
                 .CommandText = "INSERT INTO RPTGLSTATISTIC(REPNO,REPDATE,ROUNDOFF,WITHDECIMAL,REPDATE2," &
                                 "REPDATE3,REPDATE4,REPDATE5,REPDATE6,REPDATE7,REPDATE8,REPDATE9,REPDATE10) VALUES(?," &
                                 "?,?,?,?,?,?,?,?,?,?,?,?)"
                 .Parameters(0).Value = mReportNo
-                .Parameters(1).Value = VB.Format(mrepDate1, "YYYYMMDD")
-                .Parameters(2).Value = mRndOff
-                .Parameters(3).Value = mDecimalAllow
+                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
+                .Parameters.AddWithValue("?", mRndOff)
+                .Parameters.AddWithValue("?", mDecimalAllow)
+                For I = 4 To 12
+                    .Parameters.AddWithValue("?", DBNull.Value)
+                Next I
                 For I = 1 To UBound(strDtArr)
 
                     If strDtArr(I) = "Null" Then
                         .Parameters(I + 3).Value = DBNull.Value
                     Else
-                        .Parameters(I + 3).Value = VB.Format(strDtArr(I), "YYYYMMDD")
+                        .Parameters(I + 3).Value = VB.Format(CDate(strDtArr(I)), "yyyyMMdd")
                     End If
                 Next I
                 Me.ExecuteCommand(mCmdSTM, False)
