@@ -65,7 +65,7 @@ Partial Public Class dGLStatisticRep
                     ' is why the insert strips the first character. Balances of type 1 above
                     ' 9999001050000 and of type 2 up to 9999002050000 are negated.
                     strSql = "Select " & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, _
-                             "substr(b.Actype, length(b.Actype) - 1, 1) || RTrim(Ltrim(cast(A.Acno as varchar(20))))", _
+                             "substr(b.Actype, length(b.Actype), 1) || RTrim(Ltrim(cast(A.Acno as varchar(20))))", _
                              " Right(b.Actype,1)+RTrim(Ltrim(cast(A.Acno as varchar(20))))") & _
                              " As AcNo ,b.name, SUM(CASE WHEN (b.ACTYPE=1 AND A.ACNO>9999001050000) OR (b.ACTYPE=2 AND A.ACNO<=9999002050000)" & _
                              " THEN " & GetIsNullForSQL() & "(a.closingbalance,0) * -1 ELSE " & GetIsNullForSQL() & "(a.closingbalance,0) END) AS RBAL " & _
@@ -73,7 +73,7 @@ Partial Public Class dGLStatisticRep
                              " and a.trndate <= '" & GetDateStringForSQL(CDate(MultiDate(itmpDate)), False) & "' and a.branchcode =9999 GROUP BY b.ACTYPE,A.ACNO,b.name"
                 ElseIf CDate(MultiDate(itmpDate)) >= CDate(varWDate) Then
                     strSql = "Select " & IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, _
-                             "substr(b.Actype, length(b.Actype) - 1, 1) || RTrim(Ltrim(cast(A.Acno as varchar(20))))", _
+                             "substr(b.Actype, length(b.Actype), 1) || RTrim(Ltrim(cast(A.Acno as varchar(20))))", _
                              " Right(b.Actype,1)+RTrim(Ltrim(cast(A.Acno as varchar(20))))") & _
                              " As AcNo ,b.name, SUM(CASE WHEN (b.ACTYPE=1 AND A.ACNO>9999001050000) OR (b.ACTYPE=2 AND A.ACNO<=9999002050000)" & _
                              " THEN " & GetIsNullForSQL() & "(a.clearbalance,0) * -1 ELSE " & GetIsNullForSQL() & "(a.clearbalance,0) END) AS RBAL " & _
@@ -95,6 +95,11 @@ Partial Public Class dGLStatisticRep
                     itmpAcNos = Split(objRow("AcNos") & "", ",")
                     For adCntr = 0 To UBound(itmpAcNos) 'Acnos from Acnos Table
                         cmdDest.CommandText = "INSERT INTO " & mTableName & " VALUES(?,?,?,?,?,?,?,?)"
+                        If cmdDest.Parameters.Count = 0 Then
+                            For intPrm As Integer = 0 To 7
+                                cmdDest.Parameters.Add(New OleDbParameter())
+                            Next
+                        End If
                         cmdDest.Parameters(0).Value = Val(objRow("ALMNo") & "")
                         cmdDest.Parameters(1).Value = objRow("ALMDESC") & ""
                         cmdDest.Parameters(2).Value = Mid(itmpAcNos(adCntr), 2)
@@ -111,7 +116,7 @@ Partial Public Class dGLStatisticRep
                         Next adrow
                         cmdDest.Parameters(4).Value = Val(objRow("aCPERCN") & "")
                         cmdDest.Parameters(5).Value = objRow("BALCRDR") & ""
-                        cmdDest.Parameters(7).Value = Format(MultiDate(itmpDate), "YYYYMMDD")
+                        cmdDest.Parameters(7).Value = CInt(Format(CDate(MultiDate(itmpDate)), "yyyyMMdd"))
                         ExecuteCommand(cmdDest, False)
                     Next
                 Next objRow
@@ -144,6 +149,9 @@ Partial Public Class dGLStatisticRep
                     .CommandText = "INSERT INTO " & strVTmpTable & "(REPNO,ALMNO,ALMDESC," & strAmountFld & ",ALMFLAG,NEWPAGEBEF,PRNFLAG,SPECIALFLD,DRAWLINE,REFNO,RISKPER," & _
                                    "CONVFCT,STDRATIO,SHOWWODECIMAL,TITLE,DESCR,REPHEADER,REPFOOTER) " & _
                                    "VALUES(?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)"
+                    For intPrm As Integer = 0 To 17
+                        .Parameters.Add(New OleDbParameter())
+                    Next
 
                     ' OLE DB binds "?" placeholders by position, so parameter indexes must
                     ' follow the column order in the statement.
@@ -169,6 +177,9 @@ Partial Public Class dGLStatisticRep
                     .Parameters(17).Value = strRepFtr
                 Else
                     .CommandText = "UPDATE " & strVTmpTable & " SET " & strAmountFld & "=? WHERE REPNO=? AND ALMNO=? AND ALMDESC=?"
+                    For intPrm As Integer = 0 To 3
+                        .Parameters.Add(New OleDbParameter())
+                    Next
                     .Parameters(0).Value = mAmt
                     .Parameters(1).Value = mReportNo
                     .Parameters(2).Value = mALMNo
