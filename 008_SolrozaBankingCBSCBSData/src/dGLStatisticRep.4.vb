@@ -16,11 +16,11 @@ Partial Public Class dGLStatisticRep
             mColumn = ""
             mQuery = ""
             ' A start date after the end date leaves the Try with no Return, so the function gives
-            ' back False and the Finally block still runs.
+            ' back False.
             If mrepDate1 > mrepDate2 Then Exit Try
             ' The mTmpTable argument is replaced here, so every delete, insert and formula reads
-            ' "NDTLDATA" whatever the caller passed. An exit at the date check above still hands
-            ' the caller's name to the Finally block.
+            ' "NDTLDATA" whatever the caller passed. That table keeps the figures of every date and
+            ' is not dropped.
             mTmpTable = "NDTLDATA"
             With msFlexEntry
                 mCurrDate = mrepDate1
@@ -167,8 +167,6 @@ Partial Public Class dGLStatisticRep
             Return True
         Catch ex As Exception
             Return False
-        Finally
-            If mTmpTable <> "" Then DropTableExist(mTmpTable, True)
         End Try
     End Function
 End Class
