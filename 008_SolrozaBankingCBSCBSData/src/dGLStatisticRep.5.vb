@@ -265,9 +265,8 @@ Partial Public Class dGLStatisticRep
             End With
             Return True
         Catch exp As Exception
-            Return False
-        Finally
             If mTmpTable <> "" Then DropTableExist(mTmpTable, True)
+            Return False
         End Try
     End Function
 
