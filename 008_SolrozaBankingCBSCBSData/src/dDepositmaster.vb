@@ -976,6 +976,9 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             End If
 
             If pClosedDeposit = True Then
+                If pActiveDeposit = True Then
+                    pstr = pstr.Substring(0, pstr.LastIndexOf(" order by ")) & " Union "
+                End If
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                     pstr = pstr & "  select a.*, a.Acno as acno1, a.Depositnumber as Depositnumber1  " & _
                                   " from depositmaster a " & _
@@ -1607,6 +1610,7 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Dim pstr As String
             pstr = "update depositmaster set fiscalamount = " & pFiscalAmount & "  where acno =" & pAcno & " and depositnumber = " & pDepNo
             ExecuteQuery(pstr, True, 180)
+            RevertFiscalForPartWithdrawalInt = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DepositqueryDetailsForEVBEFEN", gModuleName, True)
         End Try
@@ -1975,14 +1979,14 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
                 pUpdateQuery = " update depositmaster set InterestAmount=" & InterestAmount & ",ProvisionDate ='" & GetDateStringForSQL(ProvisionDate, False) & "', AccumulateInterest =" & AccumulateInterest & ",InterestPaid = " & InterestPaid & _
                  ", FiscalAmount = " & FiscalAmount & _
                     ", CummulativeTax = " & CummulativeTax & ", YearlyTax  = " & YearlyTax & ", TDSReceived = " & TDSReceived & _
-                    ", TDSRecoverable = " & TDSRecoverable & " , TdsMaturity = " & TDSRecoverable & ", ProvisionDueDate = '" & GetDateStringForSQL(ProvisionDueDate, False) & "', EnticipatedInterest = " & EnticipatedInterest & _
+                    ", TDSRecoverable = " & TDSRecoverable & " , TdsMaturity = " & TdsMaturity & ", ProvisionDueDate = '" & GetDateStringForSQL(ProvisionDueDate, False) & "', EnticipatedInterest = " & EnticipatedInterest & _
                     " where acno = " & pAcno & " and depositnumber = " & pDepNo
             Else
                 pUpdateQuery = " update depositmaster set InterestAmount=" & InterestAmount & ",ProvisionDate ='" & GetDateStringForSQL(ProvisionDate, False) & "', AccumulateInterest =" & AccumulateInterest & ",InterestPaid = " & InterestPaid & _
                       ", InterestPaidDate = " & IIf(IsDBNull(InterestPaidDate), " Null ", "'" & GetDateStringForSQL(InterestPaidDate, False)) & _
                     "', FiscalAmount = " & FiscalAmount & _
                        ", CummulativeTax = " & CummulativeTax & ", YearlyTax  = " & YearlyTax & ", TDSReceived = " & TDSReceived & _
-                       ", TDSRecoverable = " & TDSRecoverable & " , TdsMaturity =" & TDSRecoverable & ", ProvisionDueDate = '" & GetDateStringForSQL(ProvisionDueDate, False) & "', EnticipatedInterest = " & EnticipatedInterest & _
+                       ", TDSRecoverable = " & TDSRecoverable & " , TdsMaturity =" & TdsMaturity & ", ProvisionDueDate = '" & GetDateStringForSQL(ProvisionDueDate, False) & "', EnticipatedInterest = " & EnticipatedInterest & _
                        " where acno = " & pAcno & " and depositnumber = " & pDepNo
 
             End If
