@@ -52,6 +52,8 @@ Partial Public Class dCustomerAlerts
                    ' Example: window 20-Dec-2023 to 10-Jan-2024, anniversary 05-Jan-2019 gives
                    ' 05-Jan-2023, which is outside, so 05-Jan-2024.
                    sqlStr.Append(",case " _
+                                 & " when isdate(to_char(cu.AnniversaryDate,'dd-MON-') || to_char(cp.FromDueDate,'yyyy')) = 0 " _
+                                 & " then cast(to_char(cu.AnniversaryDate,'dd-MON-') || to_char(cp.ToDueDate,'yyyy') as date) " _
                                  & " when cast(to_char(cu.AnniversaryDate,'dd-MON-') " _
                                  & " || to_char(cp.FromDueDate,'yyyy') as date) between cp.FromDueDate and cp.ToDueDate " _
                                & " then cast(to_char(cu.AnniversaryDate,'dd-MON-') " _
@@ -65,6 +67,8 @@ Partial Public Class dCustomerAlerts
                    sqlStr.Append(" CellNo =(Select Top 1 C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ), " _
                                  & " ProviderId =(Select Top 1 C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = cu.code and isnull(C.CellNo,'')<>'' and C.ProviderID > 0 order by C.CellNo, C.ProviderID ) ")
                    sqlStr.Append(",case " _
+                                 & " when isdate(convert(varchar(6),cu.AnniversaryDate,106) + ' ' + cast(year(cp.FromDueDate) as varchar)) = 0 " _
+                                 & " then cast(convert(varchar(6),cu.AnniversaryDate,106) + ' ' + cast(year(cp.ToDueDate) as varchar) as datetime) " _
                                  & " when cast(convert(varchar(6),cu.AnniversaryDate,106) " _
                                  & " + cast(year(cp.FromDueDate) as varchar) as datetime) between cp.FromDueDate and cp.ToDueDate " _
                                & " then cast(convert(varchar(6),cu.AnniversaryDate,106) " _
