@@ -149,6 +149,7 @@ NextRecord:
                 End If
             End If
         Catch obex As Exception
+            Throw
         Finally
             ' Finally also runs after the early Exit Sub calls. On Access the connection is
             ' closed; otherwise the temporary table is dropped.
@@ -294,6 +295,7 @@ NextRecord:
                 End If
             End If
         Catch obex As Exception
+            Throw
         Finally
             If DBType = DataBaseTypeEnum.SQLSERVER Then
                 cnClose()
