@@ -124,6 +124,7 @@ Skip:
                 If blnIsFromSnapshot Then dtAlerts.InsertUpdateRecordBYSS(dtTmp, cnSP, BeginTrnObject) : UpdateDataTable(dtAlertParameters, True, cnSP, BeginTrnObject) Else dtAlerts.InsertUpdateRecord(dtTmp) : UpdateDataTable(dtAlertParameters, True)
             End If
         Catch ex As Exception
+            Throw
         Finally
             ' Finally runs even on the early Exit Sub lines. Access closes the connection, and the
             ' other databases drop the work table by name.
@@ -224,6 +225,7 @@ Skip:
 
             End If
         Catch ex As Exception
+            Throw
         Finally
             If DBType = DataBaseTypeEnum.SQLSERVER Then cnClose() Else DropTableExist(tblName, True)
             If Not dtCustomer Is Nothing Then dtCustomer.Rows.Clear() : dtCustomer.Clear() : dtCustomer.Dispose() : dtCustomer = Nothing
