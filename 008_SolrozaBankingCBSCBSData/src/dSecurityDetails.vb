@@ -214,7 +214,7 @@ Public Class dSecurityDetails
             sSql = ""
             If AuthoId = EnumClass.AuthoIDEnum.NewAccount Or AuthoId = EnumClass.AuthoIDEnum.NewAcCustomer Then
                 sSql = "update securitydetails set authorised=0,supervisor=" & iSpr & ",status=9 where authorised=1"
-            ElseIf AuthoId = EnumClass.AuthoIDEnum.ModifyAccount Or AuthoId = EnumClass.AuthoIDEnum.ModifyCustomer Then
+            ElseIf AuthoId = EnumClass.AuthoIDEnum.ModifyAccount Or AuthoId = EnumClass.AuthoIDEnum.ModifyCustomer Or AuthoId = EnumClass.AuthoIDEnum.Modification Then
                 sSql = "update securitydetails set authorised=0,supervisor=" & iSpr & " where authorised=2"
             End If
             ' The branch and key conditions start with " and", so they depend on the WHERE clause
