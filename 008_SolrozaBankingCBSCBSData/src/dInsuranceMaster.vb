@@ -116,10 +116,10 @@ Public Class dInsuranceMaster
 
             Reject = True
             ' AuthoId 14 or 70 also sets status 9, which the list and date queries skip. AuthoId
-            ' 15 or 69 only records the supervisor.
+            ' 15, 69 or Modification only records the supervisor.
             If AuthoId = 14 Or AuthoId = 70 Then
                 sUpdateQ = "update InsuranceMaster set supervisor=" & iSpr & ",status=9"
-            ElseIf AuthoId = 15 Or AuthoId = 69 Then
+            ElseIf AuthoId = 15 Or AuthoId = 69 Or AuthoId = Enums.EnumClass.AuthoIDEnum.Modification Then
                 sUpdateQ = "update InsuranceMaster set supervisor=" & iSpr
             End If
 
