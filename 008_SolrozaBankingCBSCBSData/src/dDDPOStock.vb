@@ -149,7 +149,7 @@ Public Class dDDPOStock
             pSQLString = mWhere
             pDT = OpenDataTable(pSQLString, pDT, TableName, True)
 
-            If pDT.Rows.Count <= 0 Then
+            If pDT.Rows.Count > 0 Then
                 Return True
             Else
                 pDT = Nothing
