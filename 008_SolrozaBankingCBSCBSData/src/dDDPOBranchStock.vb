@@ -45,9 +45,9 @@ Public Class dDDPOBranchStock
         Dim pDT As New DataTable
         Dim pSQLString As String
         Try
-            ' A row counts as a duplicate when its StartingNo to EndingNo range contains pStartNo.
-            ' Rows with status 9 are ignored, and a null status counts as 0.
-            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And " & pStartNo & " Between StartingNo And EndingNo And DDPOInd=" & pDDPOInd & " And BranchCode=" & pBranchId & " and " & GetIsNullForSQL() & "(status,0) <> 9 "
+            ' A row counts as a duplicate when its StartingNo to EndingNo range overlaps pStartNo
+            ' to pEndNo. Rows with status 9 are ignored, and a null status counts as 0.
+            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And StartingNo <= " & pEndNo & " And EndingNo >= " & pStartNo & " And DDPOInd=" & pDDPOInd & " And BranchCode=" & pBranchId & " and " & GetIsNullForSQL() & "(status,0) <> 9 "
 
             pDT = OpenDataTable(pSQLString, pDT, TableName, True)
             If pDT.Rows.Count <> 0 Then
@@ -69,7 +69,7 @@ Public Class dDDPOBranchStock
         Try
             ' Same range test as isDuplicateEntryForSameBr, but checked against every other
             ' branch.
-            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And " & pStartNo & " Between StartingNo And EndingNo And DDPOInd=" & pDDPOInd & " And BranchCode<>" & pBranchId & " and " & GetIsNullForSQL() & "(status,0) <> 9"
+            pSQLString = dbHelper.GetSelectQuery(TableName) & " Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & "' And StartingNo <= " & pEndNo & " And EndingNo >= " & pStartNo & " And DDPOInd=" & pDDPOInd & " And BranchCode<>" & pBranchId & " and " & GetIsNullForSQL() & "(status,0) <> 9"
 
             pDT = OpenDataTable(pSQLString, pDT, TableName, True)
             If pDT.Rows.Count <> 0 Then
