@@ -44,8 +44,8 @@ Public Class dFDStock
 
     ''' <summary>
     ''' A series counts as a duplicate when any row with status other than 9 has the same series,
-    ''' ignoring case, and a range containing pStartNo. For example, existing stock A 100-199 makes
-    ''' A starting at 150 a duplicate.
+    ''' ignoring case, and a range overlapping pStartNo to pEndNo. For example, existing stock A
+    ''' 100-199 makes A 150-249 or A 1-200 a duplicate.
     ''' </summary>
     Public Function isDuplicateEntry(ByVal pSeries As String, ByVal pStartNo As Integer, ByVal pEndNo As Integer) As Boolean
         Dim dt As New DataTable
@@ -53,7 +53,7 @@ Public Class dFDStock
             Dim Sql As String
 
             Sql = "Select * From FDStock Where UPPER(Series)='" & pSeries.ToUpper.Replace("'", "''") & _
-                  "' And " & pStartNo & " Between StartingNo And EndingNo And " & GetIsNullForSQL() & "(Status,0)<>9"
+                  "' And StartingNo <= " & pEndNo & " And EndingNo >= " & pStartNo & " And " & GetIsNullForSQL() & "(Status,0)<>9"
             dt = OpenDataTable(Sql, TableName, True)
 
             ' A null table is treated as no match.
@@ -76,7 +76,7 @@ Public Class dFDStock
     End Function
 
     ''' <summary>
-    ''' Uses the same match as isDuplicateEntry but returns the matching rows.
+    ''' Returns the rows whose range contains pStartNo.
     ''' </summary>
     Public Function GetRecordBySeries_No(ByVal pSeries As String, ByVal pStartNo As Integer, Optional ByVal dt As DataTable = Nothing) As DataTable
         Try
