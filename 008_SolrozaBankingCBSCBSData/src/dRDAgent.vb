@@ -113,7 +113,7 @@ Public Class dRDAgent
 
             Dim mOpenQuery As String
             mOpenQuery = " Select " & cSearchString & " from RDAgent " & _
-                         " where BranchCode = " & pBranchCode & " and Indicator <> 9 "
+                         " where BranchCode = " & pBranchCode & " and (Indicator is null or Indicator <> 9) "
 
             If pGetCondition = GetRecordConditionEnum.Only_Authorised Then
                 mOpenQuery = mOpenQuery & " And (Indicator is null or indicator = 0)"
@@ -444,7 +444,7 @@ Public Class dRDAgent
             End If
 
             mOpenQuery = " Select " & cSearchString & " from RDAgent " & _
-                         " where BranchCode = " & pBranchCode & " and Indicator <> 9 "
+                         " where BranchCode = " & pBranchCode & " and (Indicator is null or Indicator <> 9) "
 
             If pGetCondition = GetRecordConditionEnum.Only_Authorised Then
 
