@@ -4,7 +4,8 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J10 cheque books, run as the client runs them on the SQL Server stand-in: two 25-leaf books of a new
 ' series taken into HO stock (branch 9999), despatched to branch 1001, passed, received and passed at the
-' branch; the first issued from branch stock to an SB account and passed; a leaf paid, a leaf stopped.
+' branch; the first issued from branch stock to an SB account and passed; a leaf paid, a leaf stopped, one
+' stopped through a delivery channel.
 Public Class ChequeJobTests
 
     Private Const Series As String = "J10"
@@ -98,6 +99,11 @@ Public Class ChequeJobTests
         check = New bChequeBook
         Assert.False(check.IsValidChequeNumber(acno, start + 25, 1001, Series, False))
         Assert.Equal(check.GetBusinessMessage(BusinessCommon.BusinessResource.AccountResource, "Msg0148") & "|", check.ErrorStr)
+        ' Leaf 3 stopped through a delivery channel: the book marks it, and the channel's status lookup says so.
+        Assert.True(New dDeliveryChennels().StopPayCheque(EnumClass.eDeliveryChannels.DelChnlATM, CLng(acno), start + 2, 0D, "J10 ATM STOP"))
+        Assert.True(book.GetRecordForTransaction(1001, acno, start, Series))
+        Assert.Equal("122" & New String("0"c, 22), book.PaidInd)
+        Assert.StartsWith("Stop Pay|", New bDeliveryChennels().GetChequeStatus(EnumClass.eDeliveryChannels.DelChnlATM, acno, start + 2))
 
         ' The second book issued to the account too and deleted unused: asked by the maker, passed by the
         ' checker, it leaves the account's books for the deleted books' history.
