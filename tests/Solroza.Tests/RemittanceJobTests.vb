@@ -29,6 +29,13 @@ Public Class RemittanceJobTests
         OpenHead(FundHead, "J13 FUNDING", Br)
         RemitParameters(EnumClass.RemittanceParam.DDByBranch, DDHead, "J13 DEMAND DRAFTS", "DD")
         Dim first As Integer = DraftStock()
+        ' The branch's draft parameters may name a leaf of the stock it has received.
+        Dim leaf As New bRemitParameters With {.RemitType = EnumClass.RemittanceParam.DemandDraft, .AccountCode = DDHead}
+        With leaf.RemitBrParam
+            .BranchCode = Br : .AccountCode = DDHead : .RemitType = EnumClass.RemittanceParam.DemandDraft
+            .InstrumentAlpha = Series : .InstrumentNumber = first : .MaxIssueAmount = 100000D : .MaxAmountCashIssue = 50000D
+        End With
+        Assert.True(leaf.IsValidFinal(EnumClass.DataUpdateEnum.Update), leaf.ErrorStr)
 
         FirstEntryByTransfer()
         Dim sb As Double = OpenAccountAt(Br, "ASHA RAO", 10, NewCustomer(Br, "ASHA RAO", "MS"))
