@@ -91,7 +91,7 @@ Partial Public Class dBranchDayEnd
                         ' rownum < 2 keeps one of them. When none matches, acno is NULL and the
                         ' rejoin on Acno in the final query drops the row.
                         SQLStr1 = "Create Table " & Temp1Table & " AS Select 1 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and nvl(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and dr.authorised=1 and nvl(dr.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate and rownum < 2)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -111,7 +111,7 @@ Partial Public Class dBranchDayEnd
                         ' This builds the same rows as the Oracle statement. SELECT INTO creates
                         ' the # table, and TOP 1 takes the place of rownum < 2.
                         SQLStr1 = "Select 1 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and IsNull(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and dr.authorised=1 and IsNull(dr.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -130,7 +130,7 @@ Partial Public Class dBranchDayEnd
 
                         ' Report type 2 is built the same way, from rows with crdr 4.
                         SQLStr1 = "Create Table " & Temp2Table & " AS Select 2 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and nvl(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and dr.authorised=1 and nvl(dr.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate and rownum < 2)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
@@ -146,7 +146,7 @@ Partial Public Class dBranchDayEnd
                     Else
 
                         SQLStr1 = "Select 2 as Reportype,d.branchcode,d.transactioncode, d.actype," _
-                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and d.authorised=1 and IsNull(d.status,0)=0 and " _
+                        & "case when d.fundstrf=1 then (select top 1 dr.acno from " & sBranch & " dr  where dr.TDBatchNumber = d.TDBatchNumber And dr.transactioncode = d.transactioncode and dr.authorised=1 and IsNull(dr.status,0)=0 and " _
                         & "dr.crdr = case when d.crdr=1 then 3 else 6 end and dr.TrnDate = d.TrnDate)" _
                         & " else " _
                         & "d.acno end as acno , a.name, d.particulars, d.amount,d.tdbatchnumber,d.crdr,at.Accountname,d.type,at.CurrencyCode " _
