@@ -353,11 +353,11 @@ Partial Public Class dAccountsTrn
                     If BankNature = 14 Then
                         strsql3.Append(" ,nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime ")
                     End If
-                    ' On Oracle the inner match on transactiontype drops rows whose type has no
-                    ' entry there, null types included. The SQL Server form keeps such rows with
+                    ' On Oracle the outer match on transactiontype keeps rows whose type has no
+                    ' entry there, null types included, as the SQL Server form keeps them with
                     ' an empty type name. Status is compared through nvl here and directly on SQL
                     ' Server.
-                    strsql3.Append("from " & strTempMonthlyTransactions & " m,accounts a,transactiontype tp where m.type = tp.code and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strNDispCLGCode & "")
+                    strsql3.Append("from " & strTempMonthlyTransactions & " m,accounts a,transactiontype tp where m.type = tp.code(+) and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strNDispCLGCode & "")
                     If depositNo > 0 Then strsql3.Append(" and m.depositnumber=" & depositNo & " ")
 
                     strsql4.Append("select " & strSupTransCodeTrnView _
@@ -367,7 +367,7 @@ Partial Public Class dAccountsTrn
                     If BankNature = 14 Then
                         strsql4.Append(" ,nvl(m.authorisationtime,nvl(m.entrytime,m.trndate)) as AuthoTime ")
                     End If
-                    strsql4.Append("from " & strTempMonthlyTransactions & " m,accounts a,transactiontype tp where m.type = tp.code and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strNDispCLGCode & "")
+                    strsql4.Append("from " & strTempMonthlyTransactions & " m,accounts a,transactiontype tp where m.type = tp.code(+) and m.authorised=1 and nvl(m.status,0)=0 and m.acno=a.acno  and (m.type<30 or m.type is null or m.type=45) and m.acno=" & dblAcNo & " " & strNDispCLGCode & "")
                 Else
                     strsql3.Append("select " & strSupTransCodeTrnView _
                     & ",trntype=isnull((select name from transactiontype where code=m.type),''),m.particulars, m.chequenumber,m.depositnumber,m.crdr,m.amount,m.auto as recno,m.branchcode,m.type as ttype,a.basetype," _
@@ -412,7 +412,7 @@ Partial Public Class dAccountsTrn
                 If BankNature = 14 Then
                     strSql2.Append(" ,nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime ")
                 End If
-                strSql2.Append(" from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strNDispCLGTrCode & "")
+                strSql2.Append(" from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code(+) and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strNDispCLGTrCode & "")
 
                 If depositNo > 0 Then strSql2.Append(" and d.depositnumber=" & depositNo & " ")
                 StrSql.Append("select " & strSupTransCode _
@@ -422,7 +422,7 @@ Partial Public Class dAccountsTrn
                 If BankNature = 14 Then
                     StrSql.Append(" ,nvl(d.authorisationtime,nvl(d.entrytime,d.trndate)) as AuthoTime ")
                 End If
-                StrSql.Append(" from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strNDispCLGTrCode & "")
+                StrSql.Append(" from dailytransactions d,accounts a,transactiontype tp where d.type=tp.code(+) and d.authorised=1 and NVL(d.status,0)=0 and d.acno=a.acno and (d.type<30 or d.type is null or d.type=45) and d.acno=" & dblAcNo & " " & strNDispCLGTrCode & "")
                 If depositNo > 0 Then StrSql.Append(" and d.depositnumber=" & depositNo & " ")
             Else
                 strSql2.Append("select " & strSupTransCode _
@@ -547,24 +547,24 @@ Partial Public Class dAccountsTrn
                         strsql4.Length = 0 'here only actual
                     End If
                     oBankParameters = New dBankParameters
-                    ' With a reporting server, archive rows come from it and daily rows from the
-                    ' main database, so one query cannot cover both. Each result is sorted on its
-                    ' own and then the two are merged in memory.
+                    ' With a reporting server, the scratch-table rows and the daily rows are read
+                    ' by two queries, both on the main database where the scratch table was made.
+                    ' Each result is sorted on its own and then the two are merged in memory.
                     blnReportingServer = oBankParameters.IsReportingServerEnable()
                     If strsql3.ToString.Trim <> "" Then
                         If blnReportingServer Then
                             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                                 If (BankNature = 14) And (intBaseType <> 6) Then
-                                    dtTable = OpenDataTableForReportingServer(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by     tdate,AuthoTime,recno", "Dailytransactions", True)
+                                    dtTable = OpenDataTable(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by     tdate,AuthoTime,recno", "Dailytransactions", True)
                                 Else
-                                    dtTable = OpenDataTableForReportingServer(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by     tdate,recno", "Dailytransactions", True)
+                                    dtTable = OpenDataTable(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by     tdate,recno", "Dailytransactions", True)
 
                                 End If
                             Else
                                 If (BankNature = 11 Or BankNature = 19) And (intBaseType <> 6) Then
-                                    dtTable = OpenDataTableForReportingServer(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by m.trndate,AuthoTime,recno", "Dailytransactions", True)
+                                    dtTable = OpenDataTable(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by m.trndate,AuthoTime,recno", "Dailytransactions", True)
                                 Else
-                                    dtTable = OpenDataTableForReportingServer(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by m.trndate,recno", "Dailytransactions", True)
+                                    dtTable = OpenDataTable(strsql3.ToString & " UNION ALL " & strsql4.ToString & " Order by m.trndate,recno", "Dailytransactions", True)
 
                                 End If
                             End If
