@@ -257,7 +257,7 @@ Partial Public Class bDailyTransactions
         Dim objODailyTrans As New dDailytransactions
         Try
             objODailyTrans = New dDailytransactions
-            objODailyTrans.UpdateValidTransactions(iRecNo, iSupervisor)
+            Return objODailyTrans.UpdateValidTransactions(iRecNo, iSupervisor)
         Catch ex As Exception
             Throw LANVOVEXError(ex, conProcName, g_modName)
         Finally
