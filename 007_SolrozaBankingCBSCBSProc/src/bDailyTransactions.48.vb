@@ -621,7 +621,7 @@ Partial Public Class bDailyTransactions
         Dim objDailyTran As dDailytransactions
         Try
             objDailyTran = New dDailytransactions
-            objDailyTran.updateForwardintChqDetailsByDepAcno(pTrnDate, pAcno, pChequeNo, pOpr, pDepno)
+            Return objDailyTran.updateForwardintChqDetailsByDepAcno(pTrnDate, pAcno, pChequeNo, pOpr, pDepno)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "updateForwardintChqDetailsByDepAcno", g_modName)
         End Try
