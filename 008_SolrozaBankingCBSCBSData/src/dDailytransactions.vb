@@ -477,6 +477,7 @@ Partial Public Class dDailytransactions
         Finally
             ' The connection opened by cnOpenSP is closed here on both success and failure.
             If Not IsNothing(dbcon) AndAlso dbcon.State = ConnectionState.Open Then dbcon.Close()
+            If cmd IsNot Nothing Then cmd.Dispose()
             dbcon = Nothing
             cmd = Nothing
         End Try
