@@ -104,6 +104,14 @@ Public Class ChequeJobTests
         Assert.True(book.GetRecordForTransaction(1001, acno, start, Series))
         Assert.Equal("122" & New String("0"c, 22), book.PaidInd)
         Assert.StartsWith("Stop Pay|", New bDeliveryChennels().GetChequeStatus(EnumClass.eDeliveryChannels.DelChnlATM, acno, start + 2))
+        ' Leaf 4 quoted by a debit entered at the account's branch and not yet passed is in transaction for a
+        ' voucher of another branch (whose entries number on their own, so it may carry the same auto), not for
+        ' the debit itself.
+        Transfer(acno, Head, 100D, start + 3,
+                 Sub(waiting)
+                     Assert.True(New bDailyTransactions With {.BranchCode = 1002, .TrnAuto = waiting.TrnAuto}.IsChequeInTransaction(acno, start + 3))
+                     Assert.False(New bDailyTransactions With {.BranchCode = 1001, .TrnAuto = waiting.TrnAuto}.IsChequeInTransaction(acno, start + 3))
+                 End Sub)
 
         ' The second book issued to the account too and deleted unused: asked by the maker, passed by the
         ' checker, it leaves the account's books for the deleted books' history.
@@ -125,8 +133,10 @@ Public Class ChequeJobTests
         Assert.Equal({start + 25, 1, supervisor}, {deleted.StartNo, deleted.DelOpr, deleted.DelSpr})
     End Sub
 
-    ' A transfer batch Dr drAcno / Cr crAcno, passed; the debit quotes leaf chq of the series when given.
-    Private Shared Sub Transfer(ByVal drAcno As Double, ByVal crAcno As Double, ByVal amount As Decimal, ByVal chq As Integer)
+    ' A transfer batch Dr drAcno / Cr crAcno, passed (after beforePass, when given, has seen the entered debit);
+    ' the debit quotes leaf chq of the series when given.
+    Private Shared Sub Transfer(ByVal drAcno As Double, ByVal crAcno As Double, ByVal amount As Decimal, ByVal chq As Integer,
+                                Optional ByVal beforePass As Action(Of bDailyTransactions) = Nothing)
         Dim dr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = #12/14/2026#,
             .AcNo = drAcno, .CrDr = EnumClass.TransactionNatureEnum.TransferDebit, .Amount = amount, .TrnType = 3,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher,
@@ -139,6 +149,7 @@ Public Class ChequeJobTests
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3,
             .ScrollID = dr.ScrollID, .TDBatchNumber = dr.TDBatchNumber}
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        If beforePass IsNot Nothing Then beforePass(dr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
     End Sub
