@@ -46,10 +46,12 @@ Partial Public Class dExceptionalProcedure
                 strQuery.Append("                    Else  ")
                 strQuery.Append("                    v_strSql := v_strSql || ' where ';  ")
                 strQuery.Append("                End IF; ")
-                ' A p_TOBranchCode of 9999 means all branches. No branch clause is appended and
-                ' p_BranchCode is not read.
+                ' A p_TOBranchCode of 9999 means all branches. No branch clause is appended, 1=1
+                ' closes the open where, and p_BranchCode is not read.
                 strQuery.Append("                         IF p_TOBranchCode <> 9999 THEN   ")
                 strQuery.Append("                              v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || '';  ")
+                strQuery.Append("                    ELSE  ")
+                strQuery.Append("                              v_strSql := v_strSql || ' 1=1 ';  ")
                 strQuery.Append("                    END IF;  ")
                 strQuery.Append("                        v_strSql := v_strSql || ' order by branchcode,auto ';  ")
                 strQuery.Append("                        open io_CV1 For v_strSql; ")
@@ -99,6 +101,7 @@ Partial Public Class dExceptionalProcedure
                 & "             Begin " & vbCrLf _
                 & " 				set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + '' " & vbCrLf _
                 & "             End " & vbCrLf _
+                & "             else set @strSql = @strSql + ' 1=1 ' " & vbCrLf _
                 & " 				set @strSql = @strSql + ' order by branchcode,auto ' " & vbCrLf _
                 & " 		Execute SP_ExecuteSQL @strSql " & vbCrLf _
                 & "             End " & vbCrLf _
