@@ -409,10 +409,13 @@ Partial Public Class dExceptionalProcedure
                 ' literals.
                 sql.Append("               v_strSql := v_strSql || ' from jointnames  where acno between ' || p_StAcno || '  and ' || p_EnAcno || ' '; ")
                 sql.Append("            Else  ")
-                ' In this case the branch range that follows supplies the whole WHERE condition.
+                ' In this case the branch range that follows, or 1=1 for all branches, supplies
+                ' the whole WHERE condition.
                 sql.Append("              v_strSql := v_strSql || ' from jointnames where ';  ")
                 sql.Append("              If p_TOBranchCode <> 9999 THEN   ")
                 sql.Append("                  v_strSql := v_strSql || ' branchcode between ' || p_BranchCode || ' and  ' || p_TOBranchCode || ' ';  ")
+                sql.Append("              Else  ")
+                sql.Append("                  v_strSql := v_strSql || ' 1=1 ';  ")
                 sql.Append("              End IF; ")
                 sql.Append("            END IF; ")
                 sql.Append("                 v_strSql := v_strSql || ' order by branchcode,auto ';  ")
@@ -474,6 +477,7 @@ Partial Public Class dExceptionalProcedure
                       "             Begin " & vbCrLf & _
                       " 				set @strSql = @strSql + ' branchcode between ' + str(@BranchCode,4) + ' and  ' + str(@TOBranchCode,4) + ' ' " & vbCrLf & _
                       "             End " & vbCrLf & _
+                      "             else set @strSql = @strSql + ' 1=1 ' " & vbCrLf & _
                       " 				set @strSql = @strSql + ' order by branchcode,auto ' " & vbCrLf & _
                       " 		Execute SP_ExecuteSQL @strSql " & vbCrLf & _
                       "             End " & vbCrLf & _
