@@ -107,6 +107,27 @@ Public Class DepositJobTests
     End Sub
 
     <Fact>
+    Public Sub TheInterestRunStoresTheDepositsTdsAtMaturityApartFromItsRecoverableTds()
+        Client.Run(AddressOf InterestUpdateScenario)
+    End Sub
+
+    ' The interest run's write-back of a deposit (UpdateDepMasterForIntCalc, as bFDInterest calls it)
+    ' with 30 of recoverable TDS and 12 of TDS at maturity keeps each in its own column.
+    Private Shared Sub InterestUpdateScenario()
+        Dim fd As Double = OpenAccountAt(1001, "REKHA RAO", 20, NewCustomer(1001, "REKHA RAO", "MS"), Checker(), True)
+        Dim dm As New bDepositMaster With {.BranchCode = 1001, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = WorkingDate,
+            .DateOfDeposit = WorkingDate, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 7.5D, .MaturityDate = WorkingDate.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = 10750D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bDepositMaster().UpdateDepMasterForIntCalc(fd, 1, 300D, WorkingDate, 0D, 0D, DBNull.Value, 0D, 0D, 0D, 0D, 0D,
+            30D, 12D, WorkingDate, 0D))
+        Dim back As New bDepositMaster
+        Assert.True(back.GetRecord(fd, 1))
+        Assert.Equal(30D, back.TDSRecoverable)
+        Assert.Equal(12D, back.TdsMaturity)
+    End Sub
+
+    <Fact>
     Public Sub FDReceiptStockIsTakenInAndPassed()
         Client.Run(AddressOf StockScenario)
     End Sub
