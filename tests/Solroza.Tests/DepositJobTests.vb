@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1001 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
-' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
+' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
@@ -37,6 +37,29 @@ Public Class DepositJobTests
             .Opr = 1, .CreatedOn = WorkingDate}
         p.Months(1) = 6 : p.Operator_Renamed(1) = "=" : p.RegularRate(1) = 6D : p.PrematureRate(1) = 5D
         p.Months(2) = 12 : p.Operator_Renamed(2) = "=" : p.RegularRate(2) = 7.5D : p.PrematureRate(2) = 6.5D
+        Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    <Fact>
+    Public Sub AnFDAboveThePatternsFirstAmountBandGetsItsOwnBandsRate()
+        Client.Run(AddressOf BandScenario)
+    End Sub
+
+    ' Pattern 26 from 1-Apr-2026 in two amount bands, 12 months: below 100000 7%, above it 8%.
+    Private Shared Sub BandScenario()
+        Const Banded As Short = 26
+        If New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 10000D, 0, 12) = 0 Then
+            EnterBand(Banded, 100000D, 7D)
+            EnterBand(Banded, 99999999D, 8D)
+        End If
+        Assert.Equal(7D, New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 10000D, 0, 12))
+        Assert.Equal(8D, New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 500000D, 0, 12))
+    End Sub
+
+    Private Shared Sub EnterBand(ByVal pattern As Short, ByVal upTo As Decimal, ByVal rate As Decimal)
+        Dim p As New bFDInterestRate With {.PatternNumber = pattern, .EffectiveDate = #4/1/2026#, .ExpiryDate = #3/31/2027#, .UpToLimit = upTo,
+            .MainOperator = "=", .Opr = 1, .CreatedOn = WorkingDate}
+        p.Months(1) = 12 : p.Operator_Renamed(1) = "=" : p.RegularRate(1) = rate
         Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
