@@ -141,7 +141,7 @@ Public Class dPassingLevel
             SQL = "SELECT LevelDesc.Code As LevelCode,LevelDesc.Descr AS Name," _
                   & dbHelper.GetFieldNames(TableName, "a") _
                   & " FROM PassingLevel_Net a RIGHT OUTER JOIN " & GetSubQueryForLang("LevelDesc", strUICulture) _
-                  & "  ON a.Code=LevelDesc.Code AND a.BranchGrade={0} AND UPPER(a.CurrencyCode)='{1}' ORDER BY a.Code"
+                  & "  ON a.Code=LevelDesc.Code AND a.BranchGrade={0} AND UPPER(a.CurrencyCode)='{1}' ORDER BY LevelDesc.Code"
 
             ' String.Format runs after the subquery text has been joined in, so any braces in that
             ' text would be read as placeholders.
