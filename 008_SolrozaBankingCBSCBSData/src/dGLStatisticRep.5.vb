@@ -10,7 +10,7 @@ Partial Public Class dGLStatisticRep
     ''' callers catch and return as False.
     ''' </summary>
     Private Function FormatRepDate(ByVal vDt As Object) As String
-        Dim strRepDt As String = Format(vDt, "YYYYMMDD")
+        Dim strRepDt As String = Format(CDate(vDt), "yyyyMMdd")
         Dim lngDt As Long
         If Not Long.TryParse(strRepDt, Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, lngDt) Then
             Throw New FormatException()
@@ -90,7 +90,7 @@ Partial Public Class dGLStatisticRep
 
                     .Parameters(0).Value = mALMNo
                     .Parameters(1).Value = malmDesc
-                    .Parameters(2).Value = Format(AnnxDt, "YYYYMMDD")
+                    .Parameters(2).Value = Format(AnnxDt, "yyyyMMdd")
                     .Parameters(3).Value = Math.Round(Val(mAmt), 0)
                     .Parameters(4).Value = strPrnFlag
                     .Parameters(5).Value = ForFriAmtWoRndAmt
@@ -120,7 +120,7 @@ Partial Public Class dGLStatisticRep
                     .Parameters(0).Value = mAmt
                     .Parameters(1).Value = mALMNo
                     .Parameters(2).Value = malmDesc
-                    .Parameters(3).Value = Format(AnnxDt, "YYYYMMDD")
+                    .Parameters(3).Value = Format(AnnxDt, "yyyyMMdd")
                 End If
                 ExecuteCommand(cmd, False)
             End With
@@ -219,7 +219,7 @@ Partial Public Class dGLStatisticRep
                 dtDate = mrepDate1
                 Do While dtDate <= mrepDate2
                     rsExistingRec = New DataTable
-                    rsExistingRec = OpenDataTable("SELECT * FROM " & strMemTable & " WHERE ANNX1DT=" & Format(dtDate, "YYYYMMDD") & " ORDER BY ANNX1NO", "", True)
+                    rsExistingRec = OpenDataTable("SELECT * FROM " & strMemTable & " WHERE ANNX1DT=" & Format(dtDate, "yyyyMMdd") & " ORDER BY ANNX1NO", "", True)
                     If rsExistingRec.Rows.Count <= 0 Then
                         DropTableExist(mTmpTable, True)
                         Exit Try
@@ -285,13 +285,13 @@ Partial Public Class dGLStatisticRep
                 .Parameters.Add(New OleDbParameter)
                 If AddUpd = "I" Then
                     .CommandText = "INSERT INTO " & strVTmpTable & "(ANNX1DT," & InAmountFld & ") VALUES(?,?)"
-                    .Parameters(0).Value = Format(AnnxDt, "YYYYMMDD")
+                    .Parameters(0).Value = Format(AnnxDt, "yyyyMMdd")
                     .Parameters(1).Value = Math.Round(Val(mAmt), 0)
 
                 Else
                     .CommandText = "UPDATE " & strVTmpTable & " SET " & InAmountFld & "=? WHERE ANNX1DT=?"
                     .Parameters(0).Value = Math.Round(Val(mAmt), 0)
-                    .Parameters(1).Value = Format(AnnxDt, "YYYYMMDD")
+                    .Parameters(1).Value = Format(AnnxDt, "yyyyMMdd")
                 End If
                 ExecuteCommand(cmd, False)
             End With
@@ -373,9 +373,9 @@ Partial Public Class dGLStatisticRep
                 Dim strSQL As String
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    strSQL = "Select * from (SELECT * FROM NDTLDATA WHERE ANNX1DT=" & Format(baseDt, "YYYYMMDD") & ") where Rownum < 2"
+                    strSQL = "Select * from (SELECT * FROM NDTLDATA WHERE ANNX1DT=" & Format(baseDt, "yyyyMMdd") & ") where Rownum < 2"
                 Else
-                    strSQL = "SELECT TOP 1 * FROM NDTLDATA WHERE ANNX1DT=" & Format(baseDt, "YYYYMMDD")
+                    strSQL = "SELECT TOP 1 * FROM NDTLDATA WHERE ANNX1DT=" & Format(baseDt, "yyyyMMdd")
                 End If
 
                 dtTable = OpenDataTable(strSQL, TableName, True)
