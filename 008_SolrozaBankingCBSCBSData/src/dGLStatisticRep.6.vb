@@ -27,10 +27,13 @@ Partial Public Class dGLStatisticRep
                     ' OLE DB binds the question marks by position, so the parameter order must
                     ' match the column list.
                     .CommandText = "INSERT INTO " & strVTmpTable & "(REPNO,ALMNO,ALMDESC,REPDATE,AMOUNT,AMOUNTINHN,AMOUNTINTH,AMOUNTINLAC,AMOUNTINCR,REFNO,BRANCHCODE) VALUES(?,?,?,?,?,?,?,?,?,?,?)"
+                    For intPrm As Integer = 0 To 10
+                        .Parameters.Add(New OleDbParameter())
+                    Next
                     .Parameters(0).Value = Val(mReportNo)
                     .Parameters(1).Value = Val(mALMNo)
                     .Parameters(2).Value = malmDesc
-                    .Parameters(3).Value = Format(mDt, "YYYYMMDD")
+                    .Parameters(3).Value = Format(CDate(mDt), "yyyyMMdd")
                     .Parameters(4).Value = mAmt
                     ' A nonzero mWoRnding stores the raw amount in all four scaled columns.
                     ' Otherwise, with no decimals, 12345678 gives 123457 hundreds, 12346
@@ -65,11 +68,14 @@ Partial Public Class dGLStatisticRep
                     ' Overwrites the column named by strAmtFld. That name goes straight into
                     ' the SQL, so it must be a column of the temporary table.
                     .CommandText = "UPDATE " & strVTmpTable & " SET " & strAmtFld & "=" & "? WHERE REPNO=? AND ALMNO=? AND ALMDESC=? AND REPDATE=? AND BRANCHCODE=?"
+                    For intPrm As Integer = 0 To 5
+                        .Parameters.Add(New OleDbParameter())
+                    Next
                     .Parameters(0).Value = mAmt
                     .Parameters(1).Value = mReportNo
                     .Parameters(2).Value = mALMNo
                     .Parameters(3).Value = malmDesc
-                    .Parameters(4).Value = Format(mDt, "YYYYMMDD")
+                    .Parameters(4).Value = Format(CDate(mDt), "yyyyMMdd")
                     If BrCode = "" Then
                         .Parameters(5).Value = "HO"
                     Else
@@ -79,11 +85,14 @@ Partial Public Class dGLStatisticRep
                     ' Adds the amount only to a matching row whose column is already nonzero,
                     ' so a zero column stays zero and no row is created.
                     .CommandText = "UPDATE " & strVTmpTable & " SET " & strAmtFld & "=" & strAmtFld & "+? WHERE REPNO=? AND ALMNO=? AND ALMDESC=? AND REPDATE=? AND " & strAmtFld & "<>0 AND BRANCHCODE=?"
+                    For intPrm As Integer = 0 To 5
+                        .Parameters.Add(New OleDbParameter())
+                    Next
                     .Parameters(0).Value = mAmt
                     .Parameters(1).Value = mReportNo
                     .Parameters(2).Value = mALMNo
                     .Parameters(3).Value = malmDesc
-                    .Parameters(4).Value = Format(mDt, "YYYYMMDD")
+                    .Parameters(4).Value = Format(CDate(mDt), "yyyyMMdd")
                     If BrCode = "" Then
                         .Parameters(5).Value = "HO"
                     Else
@@ -167,11 +176,11 @@ Partial Public Class dGLStatisticRep
                         strTemp = Format(mRepDate, "MMMM")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "REPYEAR" Then
-                        strTemp = Format(mRepDate, "YYYY")
+                        strTemp = Format(CDate(mRepDate), "yyyy")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
 
                     ElseIf UCase(Mid(strField, 2)) = "REPMONYR" Then
-                        strTemp = Format(mRepDate, "MMMM-YYYY")
+                        strTemp = Format(CDate(mRepDate), "MMMM-yyyy")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "FIRSTFINDT" Then
                         strTemp = Get1stFinDt(mRepDate)
@@ -196,7 +205,7 @@ Partial Public Class dGLStatisticRep
                         strTemp = Format(Today, "dd-MM-yyyy")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "SYSMONTH" Then
-                        strTemp = Format(Today, "MMMM-YYYY")
+                        strTemp = Format(Today, "MMMM-yyyy")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "FINYR1" Then
                         strTemp = Get1stFinYr(mRepDate)
