@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' (type 40, base type 4) against the gold at a margin of 10%, whose drawing power the code raises to
 ' 54000, passed; a debit of 30000 within it passes, a second one of 30000 beyond it is refused when passed.
 ' Then the gold is revalued to 70000 (bSecurityValueUpdation), and a gold loan limit (bLimit) gets her
-' gold weighed against it (bGoldSecurity) once passed.
+' gold weighed against it (bGoldSecurity) once passed; a freeze on her limit (bFrozenLimit) reads as frozen
+' until its cancel is passed.
 Public Class LimitJobTests
 
     <Fact>
@@ -131,6 +132,22 @@ Public Class LimitJobTests
         Assert.Equal({10D, 6000D, 60000D}, {goldBack.NetWeight, goldBack.Rate_Renamed, goldBack.TotalValue})
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(90000D, lineBack.UsedAmount)
+
+        ' 5000 of her cash-credit limit frozen for a month (bFrozenLimit), passed, reads as frozen; once its
+        ' cancel is marked and passed, nothing reads as frozen.
+        Dim frz As New bFrozenLimit With {.BranchCode = LoanJobTests.Br, .Acno = adv, .LimitNo = 1, .FrozenFrom = wd,
+            .FrozenUpto = wd.AddMonths(1), .FrozenAmount = 5000D, .Operator_Renamed = 1}
+        Assert.True(frz.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim frzAuto As Integer = CInt(frz.GetAvailableListByAcno_LmtNo(adv, 1).Rows(0)("auto"))
+        Assert.True(New bFrozenLimit().PassReject(frzAuto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Dim frzRead As New bLimitAccount With {.BranchCode = LoanJobTests.Br}
+        Assert.Equal(5000D, frzRead.GetFrozenLimit(adv, 1))
+        Dim cancel As New bFrozenLimit
+        Assert.True(cancel.GetRecord(frzAuto))
+        cancel.MarkForCancel = True
+        Assert.True(cancel.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(New bFrozenLimit().PassRejectForCancel(frzAuto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Assert.Equal(0D, frzRead.GetFrozenLimit(adv, 1))
     End Sub
 
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
