@@ -4,7 +4,7 @@ Imports Solroza.Banking.CBS.Enums
 
 ' J16 term deposits, run as the client runs them on the SQL Server stand-in with the database folder's
 ' starting data (branch 1001 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
-' slab of 12 months (bFDInterestRate) read by the deposit's FindRate; two fixed deposits (10000 for 12
+' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
@@ -37,6 +37,29 @@ Public Class DepositJobTests
             .Opr = 1, .CreatedOn = WorkingDate}
         p.Months(1) = 6 : p.Operator_Renamed(1) = "=" : p.RegularRate(1) = 6D : p.PrematureRate(1) = 5D
         p.Months(2) = 12 : p.Operator_Renamed(2) = "=" : p.RegularRate(2) = 7.5D : p.PrematureRate(2) = 6.5D
+        Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+    End Sub
+
+    <Fact>
+    Public Sub AnFDAboveThePatternsFirstAmountBandGetsItsOwnBandsRate()
+        Client.Run(AddressOf BandScenario)
+    End Sub
+
+    ' Pattern 26 from 1-Apr-2026 in two amount bands, 12 months: below 100000 7%, above it 8%.
+    Private Shared Sub BandScenario()
+        Const Banded As Short = 26
+        If New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 10000D, 0, 12) = 0 Then
+            EnterBand(Banded, 100000D, 7D)
+            EnterBand(Banded, 99999999D, 8D)
+        End If
+        Assert.Equal(7D, New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 10000D, 0, 12))
+        Assert.Equal(8D, New bFDInterestRate().GetInterestRate(Banded, WorkingDate, 500000D, 0, 12))
+    End Sub
+
+    Private Shared Sub EnterBand(ByVal pattern As Short, ByVal upTo As Decimal, ByVal rate As Decimal)
+        Dim p As New bFDInterestRate With {.PatternNumber = pattern, .EffectiveDate = #4/1/2026#, .ExpiryDate = #3/31/2027#, .UpToLimit = upTo,
+            .MainOperator = "=", .Opr = 1, .CreatedOn = WorkingDate}
+        p.Months(1) = 12 : p.Operator_Renamed(1) = "=" : p.RegularRate(1) = rate
         Assert.True(p.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
@@ -104,6 +127,27 @@ Public Class DepositJobTests
         Assert.Equal(6.0F, rate)
         Assert.Equal(WorkingDate.AddMonths(6), CDate(matDate))
         Assert.Equal(10609D, matAmount)
+    End Sub
+
+    <Fact>
+    Public Sub TheInterestRunStoresTheDepositsTdsAtMaturityApartFromItsRecoverableTds()
+        Client.Run(AddressOf InterestUpdateScenario)
+    End Sub
+
+    ' The interest run's write-back of a deposit (UpdateDepMasterForIntCalc, as bFDInterest calls it)
+    ' with 30 of recoverable TDS and 12 of TDS at maturity keeps each in its own column.
+    Private Shared Sub InterestUpdateScenario()
+        Dim fd As Double = OpenAccountAt(1001, "REKHA RAO", 20, NewCustomer(1001, "REKHA RAO", "MS"), Checker(), True)
+        Dim dm As New bDepositMaster With {.BranchCode = 1001, .Acno = fd, .Scheme = 20, .DepositAmount = 10000D, .DepositDate = WorkingDate,
+            .DateOfDeposit = WorkingDate, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 7.5D, .MaturityDate = WorkingDate.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = 10750D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bDepositMaster().UpdateDepMasterForIntCalc(fd, 1, 300D, WorkingDate, 0D, 0D, DBNull.Value, 0D, 0D, 0D, 0D, 0D,
+            30D, 12D, WorkingDate, 0D))
+        Dim back As New bDepositMaster
+        Assert.True(back.GetRecord(fd, 1))
+        Assert.Equal(30D, back.TDSRecoverable)
+        Assert.Equal(12D, back.TdsMaturity)
     End Sub
 
     <Fact>
