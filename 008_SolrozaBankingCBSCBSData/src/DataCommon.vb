@@ -816,6 +816,19 @@ Partial Public Class DataCommon
         End Try
     End Function
 
+    ''' <summary>Runs an update with the values bound in order to @p0, @p1, ... and returns the rows changed.</summary>
+    Protected Function ExecuteParamQuery(ByVal sql As String, ByVal ParamArray pValues() As Object) As Integer
+        Dim cmd As Common.DbCommand = Nothing
+        Try
+            cmd = GetDataCommand(sql)
+            AddParams(cmd, pValues)
+            Return cmd.ExecuteNonQuery()
+        Finally
+            If cmd IsNot Nothing Then cmd.Dispose()
+            cnClose()
+        End Try
+    End Function
+
     ''' <summary>Binds the values in order to @p0, @p1, ...; Nothing goes in as DBNull.</summary>
     Protected Sub AddParams(ByVal cmd As Common.DbCommand, ByVal pValues() As Object)
         For i As Integer = 0 To pValues.Length - 1

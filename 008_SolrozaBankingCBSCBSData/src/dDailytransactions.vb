@@ -527,19 +527,6 @@ Partial Public Class dDailytransactions
 
 #Region "Members called from the business layer (bDailyTransactions, uDailyTransactions, uCleringTransactions)"
 
-    ''' <summary>Runs an update with the values bound in order to @p0, @p1, ... and returns the rows changed.</summary>
-    Private Function ExecuteParamQuery(ByVal sql As String, ByVal ParamArray pValues() As Object) As Integer
-        Dim cmd As DbCommand = Nothing
-        Try
-            cmd = GetDataCommand(sql)
-            AddParams(cmd, pValues)
-            Return cmd.ExecuteNonQuery()
-        Finally
-            If cmd IsNot Nothing Then cmd.Dispose()
-            cnClose()
-        End Try
-    End Function
-
     ''' <summary>
     ''' Posts pAmount to the account's balance the way the insert procedure does on passing:
     ''' credits (CrDr 1-3) add and debits (CrDr 4 and above) subtract, and a deletion

@@ -449,11 +449,7 @@ Public Class dDeliveryChennels
                          ",1,'" & GetDateStringForSQL(Now) & "','" & Now.ToString(usCulture) & "'," & _
                          pAmt.ToString(usCulture) & ",'" & pParticulars.Replace("'", "''") & "',0,1)"
                 ExecuteQuery(StrSql, True, 180)
-                Dim cmd As Common.DbCommand = GetDataCommand("Update ChequeBook set PaidInd = @p0 WHERE Indicator <> 9 AND Authorised = 1 and Acno = @p1 and ChequeNumber = @p2")
-                AddParams(cmd, New Object() {PaidIndicator, pAcno, mRow.Item("ChequeNumber")})
-                cmd.ExecuteNonQuery()
-                cmd.Dispose()
-                cnClose()
+                ExecuteParamQuery("Update ChequeBook set PaidInd = @p0 WHERE Indicator <> 9 AND Authorised = 1 and Acno = @p1 and ChequeNumber = @p2", PaidIndicator, pAcno, mRow.Item("ChequeNumber"))
                 dtChequeBook.Rows(0).Item("PaidInd") = PaidIndicator
                 StopPayCheque = True
             Else
