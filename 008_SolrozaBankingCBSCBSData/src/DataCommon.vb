@@ -829,6 +829,22 @@ Partial Public Class DataCommon
         End Try
     End Function
 
+    ''' <summary>
+    ''' Numbers the added rows of one save by key: a key's first row takes pStoredNext(), the next
+    ''' number after those already stored, and each later row of that key the number after the last
+    ''' one given, since the rows before it are not stored yet. pGiven holds the last number per key.
+    ''' </summary>
+    Protected Shared Function NextNumberInSave(Of TKey)(ByVal pGiven As System.Collections.Generic.Dictionary(Of TKey, Integer), ByVal pKey As TKey, ByVal pStoredNext As Func(Of Integer)) As Integer
+        Dim lastGiven As Integer
+        If pGiven.TryGetValue(pKey, lastGiven) Then
+            lastGiven += 1
+        Else
+            lastGiven = pStoredNext()
+        End If
+        pGiven(pKey) = lastGiven
+        Return lastGiven
+    End Function
+
     ''' <summary>Binds the values in order to @p0, @p1, ...; Nothing goes in as DBNull.</summary>
     Protected Sub AddParams(ByVal cmd As Common.DbCommand, ByVal pValues() As Object)
         For i As Integer = 0 To pValues.Length - 1

@@ -32,22 +32,13 @@ Public Class dBulletInBoard
             Dim bankCode As Integer
             Dim oDate As Date
             Dim lastAuto As New System.Collections.Generic.Dictionary(Of String, Integer)
-            Dim autoKey As String
-            Dim nextAuto As Integer
             For Each dr As DataRow In dt.Rows
                 ' Only new rows get an Auto number; modified rows keep theirs. The number is set
                 ' before UpdateDataTable so the insert carries the full key.
                 If dr.RowState = DataRowState.Added Then
                     bankCode = dr("BranchCode")
                     oDate = dr("TrnDate")
-                    autoKey = bankCode & "|" & oDate.ToString(SQLDATEFORMAT(False))
-                    If lastAuto.TryGetValue(autoKey, nextAuto) Then
-                        nextAuto += 1
-                    Else
-                        nextAuto = getNextAuto(bankCode, oDate)
-                    End If
-                    lastAuto(autoKey) = nextAuto
-                    dr("Auto") = nextAuto
+                    dr("Auto") = NextNumberInSave(lastAuto, bankCode & "|" & oDate.ToString(SQLDATEFORMAT(False)), Function() getNextAuto(bankCode, oDate))
                 End If
             Next
             Return UpdateDataTable(dt, True)

@@ -36,12 +36,7 @@ Public Class dCustSignatories : Inherits DataCommon
                     ' Auto is numbered per branch from the stored maximum, so each added row must
                     ' already have BranchCode set.
                     Dim branch As Integer = CInt(dr("BranchCode"))
-                    If lastAuto.ContainsKey(branch) Then
-                        lastAuto(branch) = lastAuto(branch) + 1
-                    Else
-                        lastAuto(branch) = GetNextSignatoriesAuto(branch)
-                    End If
-                    dr("Auto") = lastAuto(branch)
+                    dr("Auto") = NextNumberInSave(lastAuto, branch, Function() GetNextSignatoriesAuto(branch))
                 End If
             Next
 

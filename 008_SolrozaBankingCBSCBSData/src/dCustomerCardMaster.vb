@@ -64,11 +64,7 @@ Public Class dCustomerCardMaster : Inherits DataCommon
             For Each dw As DataRow In dt.Rows
                 If dw.RowState = DataRowState.Added Then
                     Dim lgRowCustNo As Integer = CInt(dw("CustNo"))
-                    If Not dicNextCode.ContainsKey(lgRowCustNo) Then
-                        dicNextCode(lgRowCustNo) = GetNextCardCode(lgRowCustNo)
-                    End If
-                    dw("Code") = dicNextCode(lgRowCustNo)
-                    dicNextCode(lgRowCustNo) = dicNextCode(lgRowCustNo) + 1
+                    dw("Code") = NextNumberInSave(dicNextCode, lgRowCustNo, Function() GetNextCardCode(lgRowCustNo))
                 End If
             Next
 

@@ -42,12 +42,7 @@ Public Class dCustomerCreditLine
                     ' Only rows in the Added state get a number, just before the save. Modified
                     ' and deleted rows keep the number they already have.
                     Dim custNo As Integer = CInt(dr.Item("CustNo"))
-                    If nextNos.ContainsKey(custNo) Then
-                        nextNos(custNo) += 1
-                    Else
-                        nextNos(custNo) = GetNextCrLineNo(custNo)
-                    End If
-                    dr.Item("crlineno") = nextNos(custNo)
+                    dr.Item("crlineno") = NextNumberInSave(nextNos, custNo, Function() GetNextCrLineNo(custNo))
                 End If
             Next
             Return UpdateDataTable(dt, True)
