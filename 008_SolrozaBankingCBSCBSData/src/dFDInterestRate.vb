@@ -110,24 +110,7 @@ Public Class dFDInterestRate
                 'put intrst for daily basis if any
                 vMaturityDate = DateAdd(DateInterval.Day, CType(iDays, Double), vDepDate)
                 vMaturityDate = DateAdd(DateInterval.Month, CType(iMonth, Double), vMaturityDate)
-                Dim oRow As DataRow
-                Dim oRate As DataRow = dt.Rows(0)
-                For Each oRow In dt.Rows
-                    ' A row whose Operator is "=" covers amounts strictly below UpToLimit. Any
-                    ' other value, including null, also covers an amount equal to the limit.
-                    If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
-                        If crDepAmt < oRow.Item("UpToLimit") Then
-                            oRate = oRow
-                            Exit For
-                        End If
-                    Else
-                        If crDepAmt <= oRow.Item("UpToLimit") Then
-                            oRate = oRow
-                            Exit For
-                        End If
-                    End If
-                Next
-                oRow = Nothing
+                Dim oRate As DataRow = GetAmountBandRow(dt, crDepAmt)
                 If dt.Rows.Count <> 0 Then
                     ' A missing setting becomes "" and turns day-wise matching off. Only "1" turns
                     ' it on.
@@ -214,6 +197,21 @@ Public Class dFDInterestRate
             dt = Nothing
         End Try
     End Function
+    ''' <summary>
+    ''' The rate row of a pattern for a deposit amount: the first row whose amount band covers it,
+    ''' or the first row when none does. A row whose Operator is "=" covers amounts strictly below
+    ''' UpToLimit. Any other value, including null, also covers an amount equal to the limit.
+    ''' </summary>
+    Private Function GetAmountBandRow(ByVal dt As DataTable, ByVal pDepAmt As Decimal) As DataRow
+        For Each oRow As DataRow In dt.Rows
+            If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
+                If pDepAmt < oRow.Item("UpToLimit") Then Return oRow
+            Else
+                If pDepAmt <= oRow.Item("UpToLimit") Then Return oRow
+            End If
+        Next
+        Return dt.Rows(0)
+    End Function
     Public Function GetMaxRateForOpenEndedFD(ByVal iPattern As Short, ByVal vDepDate As Date, ByVal vCurDepAmt As Decimal) As Single
         Dim dt As DataTable = New DataTable
         Dim sSql As String
@@ -224,21 +222,7 @@ Public Class dFDInterestRate
         Try
             sSql = dbHelper.GetSelectQuery("fdinterestrate") & " where patternnumber=" & iPattern & " and '" & vDepDate.ToString(SQLDATEFORMAT, usCulture) & "'>=effectivedate and '" & vDepDate.ToString(SQLDATEFORMAT, usCulture) & "'<=expirydate"
             dt = OpenDataTable(sSql, dt, TableName)
-            Dim oRow As DataRow
-            Dim oRate As DataRow = dt.Rows(0)
-            For Each oRow In dt.Rows
-                If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
-                    If vCurDepAmt < oRow.Item("UpToLimit") Then
-                        oRate = oRow
-                        Exit For
-                    End If
-                Else
-                    If vCurDepAmt <= oRow.Item("UpToLimit") Then
-                        oRate = oRow
-                        Exit For
-                    End If
-                End If
-            Next
+            Dim oRate As DataRow = GetAmountBandRow(dt, vCurDepAmt)
             sPrefix = "RegularRate"
             fRate = 0
             ' Keeps the highest non-null RegularRate1..12. The result is 0 when all are null.
@@ -272,24 +256,9 @@ Public Class dFDInterestRate
             dt = OpenDataTable(sSql, dt, TableName)
             vMaturityDate = DateAdd(DateInterval.Day, CType(iDays, Double), vDepDate)
             vMaturityDate = DateAdd(DateInterval.Month, CType(iMonth, Double), vMaturityDate)
-            Dim oRow As DataRow
-            Dim oRate As DataRow = Nothing
-            For Each oRow In dt.Rows
-                If IIf(IsDBNull(oRow.Item("Operator")), "", oRow.Item("Operator")) = "=" Then
-                    If crDepAmt < oRow.Item("UpToLimit") Then
-                        oRate = oRow
-                        Exit For
-                    End If
-                Else
-                    If crDepAmt <= oRow.Item("UpToLimit") Then
-                        oRate = oRow
-                        Exit For
-                    End If
-                End If
-            Next
             ' With no rows or no matching slot, the result stays at the 0 set above.
             If dt.Rows.Count <> 0 Then
-                If oRate Is Nothing Then oRate = dt.Rows(0)
+                Dim oRate As DataRow = GetAmountBandRow(dt, crDepAmt)
                 For iLoopCnt = 1 To 12
                     iDayIndex = ((iLoopCnt - 1) * 5) + 7
                     If RateCompare(vDepDate, vMaturityDate, CType(IIf(IsDBNull(oRate.Item(iDayIndex)), 0, oRate.Item(iDayIndex)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 1)), 0, oRate.Item(iDayIndex + 1)), Short), CType(IIf(IsDBNull(oRate.Item(iDayIndex + 2)), "", oRate.Item(iDayIndex + 2)), String)) Then
