@@ -40,11 +40,11 @@ Partial Public Class dGLStatisticRep
                 .CommandText = "DELETE FROM RPTGLSTMANUAL WHERE REPNO=? AND REPDATE=?"
                 .Parameters.Clear()
                 .Parameters.AddWithValue("?", mReportNo)
-                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
+                .Parameters.AddWithValue("?", FormatRepDate(mrepDate1))
                 Me.ExecuteCommand(mCmdSTMAPDET, False)
                 .Parameters.Clear()
                 .Parameters.AddWithValue("?", mReportNo)
-                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
+                .Parameters.AddWithValue("?", FormatRepDate(mrepDate1))
                 .Parameters.AddWithValue("?", "")
                 .Parameters.AddWithValue("?", 0.0)
             End With
@@ -55,7 +55,7 @@ Partial Public Class dGLStatisticRep
                         If Trim(.TextMatrix(I, AmtColNo)) <> "" Then
                             mCmdSTMAPDET.CommandText = "INSERT INTO RPTGLSTMANUAL VALUES(?,?,?,?)"
                             mCmdSTMAPDET.Parameters(0).Value = mReportNo
-                            mCmdSTMAPDET.Parameters(1).Value = VB.Format(CDate(mrepDate1), "yyyyMMdd")
+                            mCmdSTMAPDET.Parameters(1).Value = FormatRepDate(mrepDate1)
                             mCmdSTMAPDET.Parameters(2).Value = .TextMatrix(I, 1)
                             mCmdSTMAPDET.Parameters(3).Value = Val(Trim(.TextMatrix(I, AmtColNo)))
                             Me.ExecuteCommand(mCmdSTMAPDET, False)
@@ -201,7 +201,7 @@ Partial Public Class dGLStatisticRep
                                 "REPDATE3,REPDATE4,REPDATE5,REPDATE6,REPDATE7,REPDATE8,REPDATE9,REPDATE10) VALUES(?," &
                                 "?,?,?,?,?,?,?,?,?,?,?,?)"
                 .Parameters(0).Value = mReportNo
-                .Parameters.AddWithValue("?", VB.Format(CDate(mrepDate1), "yyyyMMdd"))
+                .Parameters.AddWithValue("?", FormatRepDate(mrepDate1))
                 .Parameters.AddWithValue("?", mRndOff)
                 .Parameters.AddWithValue("?", mDecimalAllow)
                 For I = 4 To 12
@@ -212,7 +212,7 @@ Partial Public Class dGLStatisticRep
                     If strDtArr(I) = "Null" Then
                         .Parameters(I + 3).Value = DBNull.Value
                     Else
-                        .Parameters(I + 3).Value = VB.Format(CDate(strDtArr(I)), "yyyyMMdd")
+                        .Parameters(I + 3).Value = FormatRepDate(strDtArr(I))
                     End If
                 Next I
                 Me.ExecuteCommand(mCmdSTM, False)

@@ -116,7 +116,7 @@ Partial Public Class dGLStatisticRep
                         Next adrow
                         cmdDest.Parameters(4).Value = Val(objRow("aCPERCN") & "")
                         cmdDest.Parameters(5).Value = objRow("BALCRDR") & ""
-                        cmdDest.Parameters(7).Value = CInt(Format(CDate(MultiDate(itmpDate)), "yyyyMMdd"))
+                        cmdDest.Parameters(7).Value = CInt(FormatRepDate(MultiDate(itmpDate)))
                         ExecuteCommand(cmdDest, False)
                     Next
                 Next objRow

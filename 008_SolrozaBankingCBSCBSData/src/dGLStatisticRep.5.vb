@@ -5,9 +5,9 @@ Partial Public Class dGLStatisticRep
     Inherits DataCommon
 
     ''' <summary>
-    ''' Turns a date into the text spliced directly into SQL. NumberStyles.None accepts only digits,
-    ''' with no sign, spaces or separators, so anything else throws FormatException, which the
-    ''' callers catch and return as False.
+    ''' Turns a date into its yyyyMMdd report key, which is also spliced directly into SQL.
+    ''' NumberStyles.None accepts only digits, with no sign, spaces or separators, so anything else
+    ''' throws FormatException, which the callers catch and return as False.
     ''' </summary>
     Private Function FormatRepDate(ByVal vDt As Object) As String
         Dim strRepDt As String = Format(CDate(vDt), "yyyyMMdd")

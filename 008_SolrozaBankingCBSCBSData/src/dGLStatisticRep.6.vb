@@ -33,7 +33,7 @@ Partial Public Class dGLStatisticRep
                     .Parameters(0).Value = Val(mReportNo)
                     .Parameters(1).Value = Val(mALMNo)
                     .Parameters(2).Value = malmDesc
-                    .Parameters(3).Value = Format(CDate(mDt), "yyyyMMdd")
+                    .Parameters(3).Value = FormatRepDate(mDt)
                     .Parameters(4).Value = mAmt
                     ' A nonzero mWoRnding stores the raw amount in all four scaled columns.
                     ' Otherwise, with no decimals, 12345678 gives 123457 hundreds, 12346
@@ -75,7 +75,7 @@ Partial Public Class dGLStatisticRep
                     .Parameters(1).Value = mReportNo
                     .Parameters(2).Value = mALMNo
                     .Parameters(3).Value = malmDesc
-                    .Parameters(4).Value = Format(CDate(mDt), "yyyyMMdd")
+                    .Parameters(4).Value = FormatRepDate(mDt)
                     If BrCode = "" Then
                         .Parameters(5).Value = "HO"
                     Else
@@ -92,7 +92,7 @@ Partial Public Class dGLStatisticRep
                     .Parameters(1).Value = mReportNo
                     .Parameters(2).Value = mALMNo
                     .Parameters(3).Value = malmDesc
-                    .Parameters(4).Value = Format(CDate(mDt), "yyyyMMdd")
+                    .Parameters(4).Value = FormatRepDate(mDt)
                     If BrCode = "" Then
                         .Parameters(5).Value = "HO"
                     Else

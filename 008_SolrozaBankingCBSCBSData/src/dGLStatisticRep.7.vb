@@ -94,13 +94,13 @@ Partial Public Class dGLStatisticRep
 
                         lngERValue = mDateArr(k)
 
-                        mRepCommand.CommandText = "DELETE FROM " & strVTmpTable & " WHERE REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M
+                        mRepCommand.CommandText = "DELETE FROM " & strVTmpTable & " WHERE REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M
                         ExecuteCommand(mRepCommand, False)
 
 
                         If FirstLine Then
                             mTmpTrans = New DataTable
-                            mSQL = "SELECT * FROM " & strNTmpTable & " WHERE ANNX1DT=" & Format(CDate(lngERValue), "yyyyMMdd") & " ORDER BY ANNX1NO"
+                            mSQL = "SELECT * FROM " & strNTmpTable & " WHERE ANNX1DT=" & FormatRepDate(lngERValue) & " ORDER BY ANNX1NO"
                             mTmpTrans = OpenDataTable(mSQL, TableName, True)
                             If mTmpTrans.Rows.Count <= 0 Then GoTo ErrLabel
                         End If
@@ -118,7 +118,7 @@ Partial Public Class dGLStatisticRep
 
                             M = .TextMatrix(ReDoLine(nReSet), 0)
 
-                            mRepCommand.CommandText = "DELETE FROM " & strVTmpTable & " WHERE REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M
+                            mRepCommand.CommandText = "DELETE FROM " & strVTmpTable & " WHERE REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M
                             ExecuteCommand(mRepCommand, False)
 
                             For I = ReDoLine(nReSet) To FROMRowNum(nReSet)
@@ -162,7 +162,7 @@ Partial Public Class dGLStatisticRep
                                     mAmt = 0
                                     If .TextMatrix(I, 5) = 3 Then
                                         For J = 0 To UBound(mBranchArr)
-                                            mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                            mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
 
 
                                             If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), mAmountField, "I", mBranchArr(J)) = False Then
@@ -180,7 +180,7 @@ Partial Public Class dGLStatisticRep
                                                         strAmtField = "AMOUNTINCR"
                                                 End Select
                                                 mAmt = 0
-                                                mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                 If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), strAmtField, "U", mBranchArr(J)) = False Then
                                                     GoTo ErrLabel
                                                 End If
@@ -199,7 +199,7 @@ Partial Public Class dGLStatisticRep
                                     mAmt = 0
                                     If .TextMatrix(I, 5) = 0 Then
                                         For J = 0 To UBound(mBranchArr)
-                                            mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                            mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                             If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), mAmountField, "I", mBranchArr(J)) = False Then
                                                 GoTo ErrLabel
                                             End If
@@ -215,7 +215,7 @@ Partial Public Class dGLStatisticRep
                                                         strAmtField = "AMOUNTINCR"
                                                 End Select
                                                 mAmt = 0
-                                                mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                 If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), strAmtField, "U", mBranchArr(J)) = False Then
                                                     GoTo ErrLabel
                                                 End If
@@ -299,7 +299,7 @@ Partial Public Class dGLStatisticRep
                                         mAmt = 0
                                         If .TextMatrix(I, 5) = 3 Then
                                             For J = 0 To UBound(mBranchArr)
-                                                mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                 If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), mAmountField, "U", mBranchArr(J)) = False Then
                                                     GoTo ErrLabel
                                                 End If
@@ -316,7 +316,7 @@ Partial Public Class dGLStatisticRep
                                                             strAmtField = "AMOUNTINCR"
                                                     End Select
                                                     mAmt = 0
-                                                    mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                    mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                     If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), strAmtField, "U", mBranchArr(J)) = False Then
                                                         GoTo ErrLabel
                                                     End If
@@ -341,7 +341,7 @@ Partial Public Class dGLStatisticRep
 
                                         If .TextMatrix(I, 5) = 0 Then
                                             For J = 0 To UBound(mBranchArr)
-                                                mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                mAmt = Me.CalcFormual(mAmountField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                 If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), mAmountField, "U", mBranchArr(J)) = False Then
                                                     GoTo ErrLabel
                                                 End If
@@ -359,7 +359,7 @@ Partial Public Class dGLStatisticRep
 
                                                     mAmt = 0
 
-                                                    mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & Format(CDate(lngERValue), "yyyyMMdd") & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
+                                                    mAmt = Me.CalcFormual(strAmtField, "ALMNO", strVTmpTable, .TextMatrix(I, 24), "REPDATE=" & FormatRepDate(lngERValue) & " AND REPNO=" & M & " AND BRANCHCODE='" & mBranchArr(J) & "'")
                                                     If InsertGLPLSt(M, lngERValue, msFlexEntry.TextMatrix(I, 1), msFlexEntry.TextMatrix(I, 2), mAmt, .TextMatrix(I, 16), mAllowDecimal, msFlexEntry.TextMatrix(I, 9), strAmtField, "U", mBranchArr(J)) = False Then
                                                         GoTo ErrLabel
                                                     End If
@@ -405,7 +405,7 @@ ErrLabel:
             cmd.Parameters.Add(GetDBParameter(cmd, p & "ALM1", System.Data.DbType.Double, Val(pALMNo1)))
             cmd.Parameters.Add(GetDBParameter(cmd, p & "ALM2", System.Data.DbType.Double, Val(pALMNo2)))
             cmd.Parameters.Add(GetDBParameter(cmd, p & "REPNO", System.Data.DbType.Double, Val(mReportNo)))
-            cmd.Parameters.Add(GetDBParameter(cmd, p & "REPDATE", System.Data.DbType.String, Format(CDate(mDt), "yyyyMMdd")))
+            cmd.Parameters.Add(GetDBParameter(cmd, p & "REPDATE", System.Data.DbType.String, FormatRepDate(mDt)))
             pDiff = Val(cmd.ExecuteScalar() & "")
             Return True
         Catch ex As Exception
