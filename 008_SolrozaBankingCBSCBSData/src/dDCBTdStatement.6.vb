@@ -350,7 +350,6 @@ Partial Public Class dDCBTdStatement
                             End If
 
                             Dim DRR As DataRow
-                            DRR = rsTLnTrn.NewRow
 
                             For intRow = 0 To rsLnTrn.Rows.Count - 1
 
