@@ -259,7 +259,7 @@ Partial Public Class dGLStatisticRep
                                             End Select
                                             For J = 0 To UBound(mBranchArr)
 
-                                                If Not GetRndDiff(mAmt, .TextMatrix(I, 19), .TextMatrix(I, 20), strAmtField, mReportNo, lngERValue, "BRANCHCODE='" & mBranchArr(J) & "'") Then
+                                                If Not GetRndDiff(mAmt, .TextMatrix(I, 19), .TextMatrix(I, 20), strAmtField, M, lngERValue, "BRANCHCODE='" & mBranchArr(J) & "'") Then
                                                     GoTo ErrLabel
                                                 End If
                                                 If mAmt > 0 And .TextMatrix(I, 21) <> "N" Then
