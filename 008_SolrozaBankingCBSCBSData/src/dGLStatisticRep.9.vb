@@ -32,13 +32,13 @@ Partial Public Class dGLStatisticRep : Inherits DataCommon
             If InStrRev(StrCalc1, "*", CInt(OP - 1)) > 0 Then
                 ' Operators are tried in a fixed order, so any "*" before OP wins over a
                 ' nearer "/", "+" or "-".
-                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "*", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "*", CInt(OP - 1)) - 1)
+                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "*", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "*", CInt(OP - 1)))
             ElseIf InStrRev(StrCalc1, "/", CInt(OP - 1)) > 0 Then
-                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "/", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "/", CInt(OP - 1)) - 1)
+                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "/", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "/", CInt(OP - 1)))
             ElseIf InStrRev(StrCalc1, "+", CInt(OP - 1)) > 0 Then
-                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "+", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "+", CInt(OP - 1)) - 1)
+                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "+", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "+", CInt(OP - 1)))
             ElseIf InStrRev(StrCalc1, "-", CInt(OP - 1)) > 0 Then
-                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "-", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "-", CInt(OP - 1)) - 1)
+                LeftCalc = Mid(StrCalc1, InStrRev(StrCalc1, "-", OP - 1) + 1, OP - 1 - InStrRev(StrCalc1, "-", CInt(OP - 1)))
 
             Else
                 LeftCalc = Mid(StrCalc1, 1, OP - 1)
