@@ -47,7 +47,7 @@ Public Class dGovtChallanMaster
 				If IsRACode = False Then
 					str = "select Challanno,ChallanDesc,ReqPanTan from GovtChallanMaster"
 				Else
-					' Description is aliased to ChallanDesc only in this unfiltered branch.
+					' Description is aliased to ChallanDesc, as in the filtered branch.
 					str = "select FullRaCode,Description as ChallanDesc,0 as ReqPanTan from RACODEMaster"
 				End If
 			Else
@@ -58,7 +58,7 @@ Public Class dGovtChallanMaster
 				Else
 					' Val takes only the leading number, so text that does not start with a
 					' digit filters on subhead 0.
-					str = "select FullRaCode,Description ,0 as ReqPanTan from RACodeMaster where Subhead = " & Val(strSubHeadList)
+					str = "select FullRaCode,Description as ChallanDesc,0 as ReqPanTan from RACodeMaster where Subhead = " & Val(strSubHeadList)
 				End If
 			End If
 			
