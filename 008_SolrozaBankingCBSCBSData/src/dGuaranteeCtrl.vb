@@ -95,7 +95,7 @@ Public Class dGuaranteeCtrl
             ' Deleted rows are always excluded above. Conditions other than these three add no
             ' further status filter.
             If pGetCondition = EnumClass.GetRecordConditionEnum.New_OR_NotAuthorised Then
-                sSql &= " And (a.status is null or a.status = 0)"
+                sSql &= " And (a.status is null or a.status = 0 or a.status = 2)"
             ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.CheckAuthorised Then
                 sSql &= " And (a.status = 1)"
             ElseIf pGetCondition = EnumClass.GetRecordConditionEnum.Only_UnAuthorised Then
