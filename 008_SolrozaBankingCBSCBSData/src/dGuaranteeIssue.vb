@@ -265,13 +265,13 @@ Public Class dGuaranteeIssue : Inherits DataCommon
                         ' account's opening balance.
                         strQry.Length = 0
                         If DBType = 2 Then
-                            strQry.Append(" select a.Acno as custno, a.Name, sum(l.Amount) as limit, sum(l.drawingPower)  as DepAmount, " & _
+                            strQry.Append(" select * from (select a.Acno as custno, a.Name, sum(l.Amount) as limit, sum(l.drawingPower)  as DepAmount, " & _
                                             " (select * from (Select renewalDate From LimitAccount where acno = A.acno and nvl(Status,0) <> 9" & _
                                             " Order by renewaldate desc) where rownum < 2) LimitDate, " & _
                                             " nvl((select closingbalance from balances b where b.acno=a.acno and b.trndate='" & GetDateStringForSQL(pDrwDate) & "' and b.branchcode=a.branchcode and rownum < 2), " & _
                                             " nvl((select * from (select openingbalance from balances b where b.trndate> '" & GetDateStringForSQL(pDrwDate) & "' and b.branchcode=a.branchcode and b.acno = a.acno order by b.trndate) where rownum < 2) " & _
                                             " ,nvl(a.openingbalance,0))) as Balance,0 as overdrawn from LimitAccount l, accountmaster am, Accounts A where A.AcNo = AM.AcNo and l.acno = a.acno  " & _
-                                            " and nvl(a.status,0) <> 9 " & strBrWhere & "   and nvl(l.status,0) <> 9 and L.effectivedate < '" & GetDateStringForSQL(pDrwDate) & "' AND RowNum <= 100" & _
+                                            " and nvl(a.status,0) <> 9 " & strBrWhere & "   and nvl(l.status,0) <> 9 and L.effectivedate < '" & GetDateStringForSQL(pDrwDate) & "'" & _
                                             " GROUP BY a.BranchCode, a.acno,a.name, openingbalance ")
 
                         Else
@@ -291,6 +291,7 @@ Public Class dGuaranteeIssue : Inherits DataCommon
                         Else
                             strQry.Append(" order by sum(amount) desc")
                         End If
+                        If DBType = 2 Then strQry.Append(") where rownum <= 100")
 
 
                         ' This total ignores pDrwDate and renewal date, and covers every live
@@ -344,11 +345,11 @@ Public Class dGuaranteeIssue : Inherits DataCommon
                     dtResult = OpenDataTable(strQry.ToString)
                 Case 5 ' Account holding Customers
                     ' With DBType 1 the "#" name makes a session-local temp table. Otherwise
-                    ' TOPCUST is an ordinary table, dropped before and after use.
+                    ' an ordinary table with a name unique to this call is used, dropped before and after use.
                     If DBType = 1 Then '- Different table for SQL Scripts
                         TopCustomertable = "#" & "TOPCUST"
                     Else
-                        TopCustomertable = "TOPCUST"
+                        TopCustomertable = "TOPCUST" & System.Guid.NewGuid().ToString("N").Substring(0, 20)
                     End If
                     ' Any table left over from an earlier run is dropped before it is recreated.
                     DropTableExist(TopCustomertable)
