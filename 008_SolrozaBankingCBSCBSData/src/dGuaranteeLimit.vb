@@ -97,7 +97,7 @@ Public Class dGuaranteeLimit
             ' Only authorised limits count. Limits of 100 and 50 with 30 used give NoOfLimit 2,
             ' TotalAvailLimit 150 and AvailLimit 120. With no rows the sums fall back to 0.
             sSql = " SELECT Count(*) AS NoOfLimit," & GetIsNullForSQL() & "(Sum(Limit),0) AS TotalAvailLimit," _
-                    & GetIsNullForSQL() & "(Sum(Limit) - Sum(UsedLimit),0) AS AvailLimit" _
+                    & GetIsNullForSQL() & "(Sum(Limit) - " & GetIsNullForSQL() & "(Sum(UsedLimit),0),0) AS AvailLimit" _
                     & " FROM GuaranteeLimit WHERE acno=" & pAcno & " AND Authorised=1 "
 
             GetLimitEntryTimeDtl = OpenDataTable(sSql, TableName)
