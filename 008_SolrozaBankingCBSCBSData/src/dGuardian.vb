@@ -22,7 +22,7 @@ Public Class dGuardian
         Try
             ' Auto is numbered per branch, taken from the first row's BranchCode. All added rows
             ' are assumed to share that branch.
-            Dim nAuto As Integer : nAuto = GetNextGuardianAuto(dt.Rows(0)("BranchCode"))
+            Dim nAuto As Integer : nAuto = GetNextGuardianAuto(dt.Rows(0)("BranchCode", If(dt.Rows(0).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)))
             For Each oRow As DataRow In dt.Rows
                 ' Only added rows are numbered, and existing rows keep their Auto.
                 If oRow.RowState = DataRowState.Added Then
