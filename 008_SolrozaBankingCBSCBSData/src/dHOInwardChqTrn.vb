@@ -179,7 +179,7 @@ Public Class dHOInwardChqTrn
         Dim strsqlQuery As String
         Try
 
-            strsqlQuery = dbHelper.GetSelectQuery("hoinwardchqtrn") & " where Startno = " & plgstartNo & " AND SERIES = '" & Replace(pSeriesAlpha, "'", "''") & "' and currencycode='" & Replace(pCurrencyCode, "'", "''") & "'"
+            strsqlQuery = "select count(*) from hoinwardchqtrn where Startno = " & plgstartNo & " AND SERIES = '" & Replace(pSeriesAlpha, "'", "''") & "' and currencycode='" & Replace(pCurrencyCode, "'", "''") & "'"
 
             If pBranchCode <> 0 Then
                 strsqlQuery = strsqlQuery & ""
