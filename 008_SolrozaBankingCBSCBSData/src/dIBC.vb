@@ -72,7 +72,7 @@ Public Class dIBC
                 Case EnIBcOperationType.ChequeRealisationReject
                     sSql = sSql & " and isBookingAuthorised <> " & vcYesFlag & " and ischqcanceled <>  " & vcYesFlag
                 Case EnIBcOperationType.ChequeReceivedAuthorisation
-                    sSql = sSql & " and ischqrealised = " & vcYesFlag & " and ischqrealisedauthorised <>  " & vcYesFlag & " and ischqcanceled <>  " & vcYesFlag
+                    sSql = sSql & " and isChqReceived = " & vcYesFlag & " and ischqReceivedAuthorised <>  " & vcYesFlag & " and ischqcanceled <>  " & vcYesFlag
                 Case EnIBcOperationType.ChequeRealisedAuthorisation
                     sSql = sSql & " and ischqrealised = " & vcYesFlag & " and ischqrealisedauthorised <>  " & vcYesFlag & " and ischqcanceled <>  " & vcYesFlag
                 Case EnIBcOperationType.ChequeRemit
