@@ -263,7 +263,7 @@ Public Class dIBUserMaster
            Try
 
                If strQuery.Trim.Length = 0 Then
-                   strQuery = "UPDATE IBUserMaster Set ISTPINPRINTED=1,TPINPRINTEDOPR=" & pUserID & ",TPINPRINTEDDATETIME='" & GetDateStringForSQL(pWorkingDate, False) & "',NOOFTIMESTPINPRINTED=" & GetIsNullForSQL() & "(NOOFTIMESTPINPRINTED,0)+1 WHERE USERID = '" & pCustId & "'"
+                   strQuery = "UPDATE IBUserMaster Set ISTPINPRINTED=1,TPINPRINTEDOPR=" & pUserID & ",TPINPRINTEDDATETIME='" & GetDateStringForSQL(pWorkingDate, False) & "',NOOFTIMESTPINPRINTED=" & GetIsNullForSQL() & "(NOOFTIMESTPINPRINTED,0)+1 WHERE CUSTID = " & pCustId
                End If
 
                ExecuteQuery(strQuery, True, 180)
@@ -303,7 +303,7 @@ Public Class dIBUserMaster
 
                    If rsChk.Rows.Count > 0 Then
                        If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                           strSelect = "select alphauserid, nvl(numuserid,0) as numuserid from ibusermaster where UPPER(alphauserid) = '" & rsChk.Rows(0).Item("alphauserid").ToString().ToUpper & "' AND rownum < 2 order by numuserid desc"
+                           strSelect = "select * from (select alphauserid, nvl(numuserid,0) as numuserid from ibusermaster where UPPER(alphauserid) = '" & rsChk.Rows(0).Item("alphauserid").ToString().ToUpper & "' order by numuserid desc) where rownum < 2"
                        Else
                            strSelect = "select top 1 alphauserid, isnull(numuserid,0) as numuserid from ibusermaster where alphauserid = '" & rsChk.Rows(0).Item("alphauserid") & "' order by numuserid desc"
                        End If
@@ -370,7 +370,7 @@ Public Class dIBUserMaster
                strSql = "Delete from Custcelldetails where CustId=" & pCustomerNo
                ExecuteQuery(strSql, True, 180)
 
-               If pProviderId > 0 And pMobNo & "" > 0 Then
+               If pProviderId > 0 AndAlso Val(pMobNo & "") > 0 Then
                    strSql = "Insert into Custcelldetails (CustId,CellNo,ProviderId,Status) values (" & pCustomerNo & ",'" & pMobNo & "'," & pProviderId & ",1)"
                    ExecuteQuery(strSql, True, 180)
                End If
@@ -612,6 +612,7 @@ Public Class dIBUserMaster
                    End If
                Else
                    If objReport.GetReport(10060, EnumClass.RptFileTypeEnum.eRptFileOption_Text, True) Then
+                       objReport.m_Report.Database.Tables(0).SetDataSource(mrsReptype)
                        txtBranchName = objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("txtBrName")
                        txtBranchName.Text = ""
 
@@ -690,9 +691,9 @@ Public Class dIBUserMaster
 
            Try
                If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                   ExecuteQuery("Insert Into IBPinPrintHistory (Auto,PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (" & GetNextSequenceValue("SEQ_IBPINPRINTHISTORY") & "," & pPinType & "," & pCustId & ",'" & SqlText(pUserID) & "',to_Date('" & GetDateStringForSQL(pWorkingDate, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','dd-Mon-yyyy HH24:MI:ss'),'" & GetDateStringForSQL(pWorkingDate, False) & "'," & pOpr & "," & pNode & ",'" & SqlText(pClientIP) & "')", True, 180)
+                   ExecuteQuery("Insert Into IBPinPrintHistory (Auto,PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (" & GetNextSequenceValue("SEQ_IBPINPRINTHISTORY") & "," & pPinType & "," & pCustId & ",'" & SqlText(pUserID) & "',to_Date('" & GetDateStringForSQL(pPrintDateTime, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','dd-Mon-yyyy HH24:MI:ss'),'" & GetDateStringForSQL(pWorkingDate, False) & "'," & pOpr & "," & pNode & ",'" & SqlText(pClientIP) & "')", True, 180)
                Else
-                   ExecuteQuery("Insert Into IBPinPrintHistory (PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (" & pPinType & "," & pCustId & ",'" & SqlText(pUserID) & "','" & GetDateStringForSQL(pWorkingDate, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','" & GetDateStringForSQL(pWorkingDate, False) & "'," & pOpr & "," & pNode & ",'" & SqlText(pClientIP) & "')", True, 180)
+                   ExecuteQuery("Insert Into IBPinPrintHistory (PinType,CustId,UserID,PrintTime,WorkingDate,Oprerator,TerminalID,ClientIP) Values (" & pPinType & "," & pCustId & ",'" & SqlText(pUserID) & "','" & GetDateStringForSQL(pPrintDateTime, False) & " " & TimeOfDay.ToString("HH:mm:ss") & "','" & GetDateStringForSQL(pWorkingDate, False) & "'," & pOpr & "," & pNode & ",'" & SqlText(pClientIP) & "')", True, 180)
                End If
 
                Return True
