@@ -38,11 +38,19 @@ Public Class dIWChqDetails
         Try
 
             Dim dr As DataRow
+            Dim nextAutos As New System.Collections.Generic.Dictionary(Of String, Integer)
+            Dim sKey As String
             ' Only added rows get a new auto, so existing rows keep their number.
             For Each dr In rs.Rows
                 If dr.RowState = DataRowState.Added Then
                     ' BranchCode and TrnDate must already be set on an added row before saving.
-                    dr("auto") = GetNextAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate")))
+                    sKey = CInt(dr("BranchCode")) & "|" & CDate(dr("TrnDate")).ToString(SQLDATEFORMAT(False))
+                    If nextAutos.ContainsKey(sKey) Then
+                        nextAutos(sKey) = nextAutos(sKey) + 1
+                    Else
+                        nextAutos(sKey) = GetNextAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate")))
+                    End If
+                    dr("auto") = nextAutos(sKey)
                 End If
             Next
 
