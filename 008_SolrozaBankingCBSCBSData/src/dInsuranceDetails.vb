@@ -153,7 +153,7 @@ Public Class dInsuranceDetails
         Dim sSql As String
         Try
 
-            sSql = "select i.Acno,a.Name,i.LimitNumber,i.SecurityCode,i.SecuritySrNo,PolicyNo,i.operator,u.Alphacode from  insurancedetails i,Accounts a,users u where i.acno=a.acno and isnull(i.supervisor,0)=0 and i.operator=u.code and i.branchcode =  " & pBranchcdoe
+            sSql = "select i.Acno,a.Name,i.LimitNumber,i.SecurityCode,i.SecuritySrNo,PolicyNo,i.operator,u.Alphacode from  insurancedetails i,Accounts a,users u where i.acno=a.acno and " & GetIsNullForSQL() & "(i.supervisor,0)=0 and i.operator=u.code and i.branchcode =  " & pBranchcdoe
 
             Return OpenDataTable(sSql, TableName, True)
         Catch expErr As Exception
