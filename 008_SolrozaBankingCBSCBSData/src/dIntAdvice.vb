@@ -316,7 +316,7 @@ Partial Public Class dIntAdvice
     ''' <summary>
     ''' Reads IntRateMaster rows with ratetype 2, which give rate slots 1 to 5 and put ratetype in
     ''' drpattern. The old rates come from the row for the same account that ends the day before,
-    ''' and only acno and the ending date are matched.
+    ''' and acno, ratetype and the ending date are matched.
     ''' </summary>
     Public Function fGetDrPattern() As DataTable
         Dim SQLStr As String
@@ -327,11 +327,11 @@ Partial Public Class dIntAdvice
                 SQLStr = "select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                              " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                             "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
-                             " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
-                             " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
-                             " (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
-                             " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5 , " & _
+                             "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
+                             " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
+                             " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
+                             " (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
+                             " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5 , " & _
                              " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                              "b.StartingDate , b.EndingDate, " & _
                              " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
@@ -345,11 +345,11 @@ Partial Public Class dIntAdvice
                 SQLStr = "select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                              " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                             "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster  d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster  d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
                              " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                              "b.StartingDate , b.EndingDate, " & _
                              " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
@@ -520,7 +520,7 @@ Partial Public Class dIntAdvice
         Try
             ' The select from GetSelectQuery is aliased "a" directly, so it must end with the
             ' table name.
-            SQLStr = dbHelper.GetSelectQuery("IntAppliedDetails") & " a where IntApplyDate Between '" & GetDateStringForSQL(StartDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "' and c.branchcode between " & StartBranch & " and " & EndBranch & " and c.acno between " & StartAcNo & " and " & EndAcno
+            SQLStr = dbHelper.GetSelectQuery("IntAppliedDetails") & " a where IntApplyDate Between '" & GetDateStringForSQL(StartDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "' and a.branchcode between " & StartBranch & " and " & EndBranch & " and a.acno between " & StartAcNo & " and " & EndAcno
 
             fGetIntAppliedDetails = OpenDataTable(SQLStr, TableName, True)
         Catch ex As Exception
@@ -552,7 +552,7 @@ Partial Public Class dIntAdvice
                 TotStrLen = Len(OrderBy)
                 pPos = 1
 
-                pStr = OrderBy
+                pStr = ""
 
                 Do While True
                     If Mid(OrderBy, pPos, 1) = "," Then
@@ -569,11 +569,12 @@ Partial Public Class dIntAdvice
                         ElseIf CShort(pStr) = 1 Then
                             pFinalStr = pFinalStr & "AcNo "
                         End If
+                        pStr = ""
                     Else
                         pStr = pStr & Mid(OrderBy, pPos, 1)
                     End If
                     pPos = pPos + 1
-                    If pPos >= TotStrLen Then
+                    If pPos > TotStrLen Then
                         TotCommaCnt = TotCommaCnt + 1
 
                         If pFinalStr = "" Then
@@ -591,7 +592,7 @@ Partial Public Class dIntAdvice
                         ElseIf CShort(pStr) = 1 Then
                             pFinalStr = pFinalStr & "AcNo "
                         End If
-
+                        Exit Do
                     End If
                 Loop
                 fGetOrderByStr = pFinalStr
@@ -751,7 +752,7 @@ Partial Public Class dIntAdvice
 
             ' This tail is shared by both database texts. The date range applies to the pattern's
             ' StartingDate, not to the correction date.
-            SQLStr = SQLStr & " and c.acno between " & StartAcNo & " and " & EndAcno & _
+            SQLStr = SQLStr & " and a.acno =f.acno and f.newvalue =b.fldsiqtype and c.acno between " & StartAcNo & " and " & EndAcno & _
                              " and b.StartingDate between '" & GetDateStringForSQL(StartDate, False) & "' " & _
                              "  and '" & GetDateStringForSQL(EndDate, False) & "' " & _
                              "  and a.branchcode between " & StartBranch & " and " & EndBranch
@@ -782,7 +783,7 @@ Partial Public Class dIntAdvice
                                     " 0 as oldrate2,0 as oldrate3,0 as oldrate4,0 as oldrate5,0 as oldrate6,0 as oldrate7,  " & _
                                     " 0 as oldrate8,0 as oldrate9,0 as oldrate10,  " & _
                                     " b.StartingDate , b.EndingDate,0 as crpattern, 0 as drpattern,  " & _
-                                    " b.plrno as plrpattern, 0 as PLR  " & _
+                                    " b.plrno as plrpattern, 0 as fldsiq  " & _
                                     " from accountmaster a, plrrate b, accounts c, customer e, changehistory f,tableandfieldnames g  " & _
                                     " Where a.PLR = b.PLRNo And a.Acno = c.Acno And c.CustomerNumber = e.Code  " & _
                                     " and a.acno =f.acno and f.newvalue =b.plrno  " & _
@@ -797,7 +798,7 @@ Partial Public Class dIntAdvice
                                    " 0 as oldrate2,0 as oldrate3,0 as oldrate4,0 as oldrate5,0 as oldrate6,0 as oldrate7,  " & _
                                    " 0 as oldrate8,0 as oldrate9,0 as oldrate10, c.CurrencyCode,  " & _
                                    " b.StartingDate , b.EndingDate,0 as crpattern, 0 as drpattern,  " & _
-                                   " b.plrno as plrpattern, 0 as PLR  " & _
+                                   " b.plrno as plrpattern, 0 as fldsiq  " & _
                                    " from accountmaster a, plrrate b, accounts c, customer e, changehistory f,tableandfieldnames g  " & _
                                    " Where a.PLR = b.PLRNo And a.Acno = c.Acno And c.CustomerNumber = e.Code  " & _
                                    " and a.acno =f.acno and f.newvalue =b.plrno  " & _
@@ -910,7 +911,7 @@ Partial Public Class dIntAdvice
                             "  and e.trnDate>=a.IntApplydate order by e.acno,e.trnDate) where rownum < 2)," & _
                             "c.openingbalance)) as Openingbalance," & _
                             "nvl((select * from (select openingbalance from balances e where  e.acno=a.acno  " & _
-                            " and e.trnDate>a.IntApplydate   order by e.acno,e.trnDate Desc) where rownum < 2)," & _
+                            " and e.trnDate>a.IntApplydate   order by e.acno,e.trnDate) where rownum < 2)," & _
                             "b.clearbalance) as Closingbalance,  " & _
                             " round(a.drinterest,0) as drinterest,  " & _
                             " round(a.agclginterest,0) as agclginterest," & _
@@ -936,7 +937,7 @@ Partial Public Class dIntAdvice
                          " order by e.acno,e.trnDate),c.openingbalance)) as Openingbalance," & _
                          "isnull((select top 1 openingbalance from balances e where  e.acno=a.acno  " & _
                          " and e.trnDate>a.IntApplydate  " & _
-                         " order by e.acno,e.trnDate Desc),b.clearbalance) as Closingbalance,  " & _
+                         " order by e.acno,e.trnDate),b.clearbalance) as Closingbalance,  " & _
                          " round(a.drinterest,0) as drinterest,  " & _
                          " round(a.agclginterest,0) as agclginterest," & _
                          " round(a.penalinterest,0) as penalinterest,  " & _
@@ -1090,7 +1091,7 @@ Partial Public Class dIntAdvice
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 SQLStr = " select b.acno,b.name,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,  " & _
                             " d.CrInterest , d.penalInterestInd,d.intfromdate,d.inttodate,   " & _
-                            " (Select * from (select ClosingBalANCE from intapplieddetails d,balances e where  e.acno=d.acno  " & _
+                            " (Select * from (select ClosingBalANCE from balances e where  e.acno=d.acno  " & _
                             " and e.trnDate<=d.IntApplydate  " & _
                             " order by e.acno,trnDate Desc) where RowNum<2 ) as balance,a.clearbalance, b.CurrencyCode   " & _
                             " from intapplieddetails d,accountmaster a, accounts b, customer c  " & _
@@ -1102,7 +1103,7 @@ Partial Public Class dIntAdvice
             Else
                 SQLStr = " select b.acno,b.name,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,  " & _
                             " d.CrInterest , d.penalInterestInd,d.intfromdate,d.inttodate,   " & _
-                            " (select top 1 ClosingBalANCE from intapplieddetails d,balances e where  e.acno=d.acno  " & _
+                            " (select top 1 ClosingBalANCE from balances e where  e.acno=d.acno  " & _
                             " and e.trnDate<=d.IntApplydate  " & _
                             " order by e.acno,trnDate Desc) as balance,a.clearbalance, b.CurrencyCode  " & _
                             " from intapplieddetails d,accountmaster a, accounts b, customer c  " & _
