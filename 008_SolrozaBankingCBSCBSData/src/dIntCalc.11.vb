@@ -273,6 +273,7 @@ Partial Public Class dIntCalc
                 strSQL = "select min(InstalmentDate) as InstalmentDate from LoanRepaymentsSchedule where Acno=" & dblacno
                 objData = ExecuteScalar(strSQL, True)
             End If
+            If IsDBNull(objData) Then Return Date.MinValue
             Return objData
         Catch ex As Exception
             Throw LANVOVEXError(ex, "getLastPayInstDate", gModuleName)
