@@ -134,12 +134,12 @@ Partial Public Class dIntCalc
                       "  and NVL(am.crinterestappldate,a.openingdate) <='" & dtMinProdDay.ToString(SQLDATEFORMAT(False)) & "' and a.actype= " & shtActype & " and a.branchcode=" & intBranchCode & " group by a.acno ) a " & _
                       " inner join accountmaster am   on a.acno =am.acno left outer join creditratepattern c on am.crpattern=c.code and  c.startingdate < '" & dtMinProdDay.ToString(SQLDATEFORMAT(False)) & "' and c.endingdate > '" & dtMaxProdDay.ToString(SQLDATEFORMAT(False)) & "'"
             Else
-                ' The SQL Server form uses isnull and top 1 where Oracle uses nvl, min and rownum.
+                ' The SQL Server form uses isnull and top 1 where Oracle uses nvl and rownum.
                 strSql = " select a.Auto,a.Acno,a.IntFromDate,a.IntToDate,am.CrPattern,'" & dtMinProdDay.ToString(SQLDATEFORMAT(False)) & "' as productdate," & _
                         "a.Monthid,   a.Productdays,a.crProduct,   case when a.crproduct <= c.amount1 then rate1 when    a.crproduct <= c.amount2 then c.rate2 end as CrRate " & _
                         " from( select 1 as auto, a.acno,'" & dtMinProdDay.ToString(SQLDATEFORMAT(False)) & "' as IntFromDate,'" & dtMaxProdDay.ToString(SQLDATEFORMAT(False)) & "' as IntToDate, " & _
                         " isnull(min(am.crpattern),0) as CrPattern,'" & dtCalcDate.ToString(SQLDATEFORMAT(False)) & "' as productdate, " & dtMinProdDay.Month & " as MonthId," & System.DateTime.DaysInMonth(dtMaxProdDay.Year, dtMaxProdDay.Month) & _
-                        "  as ProductDays, isnull(  (select top 1 minbal.balance from( " & _
+                        "  as ProductDays, isnull(  (select min(minbal.balance) from( " & _
                       " select min(closingBalance) as balance  from balances b where trndate  between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString(SQLDATEFORMAT(False)) & "' and '" & dtMaxProdDay.ToString(SQLDATEFORMAT(False)) & "' and  b.acno =a.acno " & _
                       " union all  select min(openingbalance) as balance  from balances b where trndate between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString(SQLDATEFORMAT(False)) & "' and '" & dtMaxProdDay.ToString(SQLDATEFORMAT(False)) & "' and b.acno =a.acno" & _
                       " union all  select min(closingBalance) as balance from balances b where trndate = '" & dtMinProdDay.ToString(SQLDATEFORMAT(False)) & "' and  b.acno =a.acno) minbal) ,isnull((select top 1 b.openingbalance from balances b " & _
@@ -203,10 +203,10 @@ Partial Public Class dIntCalc
 
                     ' Oracle applies the same formula rounded to 2 places, so 10000 at 4 gives
                     ' 1.10.
-                    strSql = "update " & strTemtblName & " set CrInterest = (select round(((case when " & GetIsNullForSQL() & "(a.crproduct,0) < 0 then 0 else " & GetIsNullForSQL() & _
+                    strSql = "update " & strTemtblName & " t set CrInterest = (select round(((case when " & GetIsNullForSQL() & "(a.crproduct,0) < 0 then 0 else " & GetIsNullForSQL() & _
                                 "(a.crproduct,0) end)*(" & GetIsNullForSQL() & "(a.crRate,0))/36500),2)  from " & strTemtblName & " a, accounts ac, accounttypebranchparameters ab " & _
-                                " where a.acno = ac.acno And ac.actype = ab.code And ac.branchcode = ab.branchcode And ac.currencycode = ab.currencycode And " & GetIsNullForSQL() & _
-                                "(a.crproduct,0) >= " & GetIsNullForSQL() & "(ab.MinBalForIntCal, 0)) and a.productdate = '" & dtProdDay.ToString("dd-MMM-yyyy") & "'"
+                                " where a.rowid = t.rowid And a.acno = ac.acno And ac.actype = ab.code And ac.branchcode = ab.branchcode And ac.currencycode = ab.currencycode And " & GetIsNullForSQL() & _
+                                "(a.crproduct,0) >= " & GetIsNullForSQL() & "(ab.MinBalForIntCal, 0)) where t.productdate = '" & dtProdDay.ToString("dd-MMM-yyyy") & "'"
                 Else
                     ' Daily interest is the product times the annual percentage rate over 36500,
                     ' that is 365 days times 100. For example, 10000 at 4 gives 1.0958..., which
