@@ -43,7 +43,7 @@ Partial Public Class dIntCalc
             ' are read only up to the day before it. The working-date row is then built from the
             ' live balance below. Otherwise balances are read through the end date.
             If dtLockingDate <= dtUserInputEndDate And dtLockingDate > mTransDate Then
-                strSql = "insert into " & strTemtblName & " select b.* from balances b,accounts a where a.acno=b.acno and a.branchcode = b.branchcode and a.basetype = 2 and a.actype = " & mActype & " and a.status <> 9 and a.branchcode = " & mBranchcode & " and b.trndate between '" & mTransDate.ToString(SQLDATEFORMAT(False)) & "' and '" & GetDateStringForSQL(dtUserInputEndDate.AddDays(-1), False) & "'  and b.acno between " & dblFromAcno & " and " & dblToAcno
+                strSql = "insert into " & strTemtblName & " select b.* from balances b,accounts a where a.acno=b.acno and a.branchcode = b.branchcode and a.basetype = 2 and a.actype = " & mActype & " and a.status <> 9 and a.branchcode = " & mBranchcode & " and b.trndate between '" & mTransDate.ToString(SQLDATEFORMAT(False)) & "' and '" & GetDateStringForSQL(dtLockingDate.AddDays(-1), False) & "'  and b.acno between " & dblFromAcno & " and " & dblToAcno
             Else
                 strSql = "insert into " & strTemtblName & " select b.* from balances b,accounts a where a.acno=b.acno and a.branchcode = b.branchcode and a.basetype = 2 and a.actype = " & mActype & " and a.status <> 9 and a.branchcode = " & mBranchcode & " and b.trndate between '" & mTransDate.ToString(SQLDATEFORMAT(False)) & "' and '" & GetDateStringForSQL(dtUserInputEndDate, False) & "'  and b.acno between " & dblFromAcno & " and " & dblToAcno
             End If
@@ -76,7 +76,7 @@ Partial Public Class dIntCalc
                 ' holding the posting date. The base balance is the opening balance of the first
                 ' balances row on or after the posting date, or the account's opening balance when
                 ' there is none.
-                strSql = "select m.acno,valuedate as Trndate,0 as Openingbalance,m.branchcode,m.amount,trndate as valuedate,isnull((select top 1 openingbalance from balances where Acno=m.Acno and TrnDate >=m.trndate),a.OpeningBalance) as ClosingBalance ," & _
+                strSql = "select m.acno,valuedate as Trndate,0 as Openingbalance,m.branchcode,m.amount,trndate as valuedate,isnull((select top 1 openingbalance from balances where Acno=m.Acno and TrnDate >=m.trndate order by TrnDate),a.OpeningBalance) as ClosingBalance ," & _
                           "m.crdr into " & mTableValDate13 & "   from monthlytrnview  m,accounts a where a.acno=m.acno and trndate <> ValueDate and m.status = 0 and TYPE<26 and m.Acno between " & dblFromAcno & " and " & dblToAcno & " and TrnDate between '" & mTransDate.ToString(SQLDATEFORMAT(False)) & "' and '" & GetDateStringForSQL(dtUserInputEndDate, False) & "'  order by valuedate"
                 ExecuteQuery(strSql, False, 180)
                 strSql = "create index ix_" & strTemtblName & "_Acnotrndate  on " & strTemtblName & "(acno,trndate)"
@@ -234,8 +234,8 @@ Partial Public Class dIntCalc
                 ExecuteQuery(strSql, False, 180)
 
                 'fetching clearings
-                dtMonthDate = dtUserInputStDate
-                ' Reads one transaction table per month, stepping from the start date. Months
+                dtMonthDate = New Date(dtUserInputStDate.Year, dtUserInputStDate.Month, 1)
+                ' Reads one transaction table per month, from the start date's month. Months
                 ' without a table are skipped.
                 Do While dtMonthDate <= dtUserInputEndDate
                     strSql = GetTrnMonthTableName(dtMonthDate, False)
@@ -270,8 +270,8 @@ Partial Public Class dIntCalc
                 ' A clearing counts only when the work table has a row for the account on the
                 ' clearing's booking date.
                 strSql = " update t set clearingAmt = clgproduct" & _
-                         " from  " & strTemtblName & " t," & strTmp & _
-                         " t1  where t.acno=t1.acno and t1.trndate = t.trndate "
+                         " from  " & strTemtblName & " t,(select acno,trndate,sum(clgproduct) as clgproduct from " & strTmp & _
+                         " group by acno,trndate) t1  where t.acno=t1.acno and t1.trndate = t.trndate "
                 ExecuteQuery(strSql, False, 180)
 
                 ' The clearing product is taken off the balance-times-days product before NewRate
@@ -309,7 +309,7 @@ Partial Public Class dIntCalc
                     strSql = "update " & strTemtblName & " set crinterestamt = isnull(closingbalance,0) * isnull(crrate,0) * isnull(days,0) /36500"
                     ExecuteQuery(strSql, False, 180)
                 Else
-                    strSql = " update " & strTemtblName & "  set Applieddate = '" & GetDateStringForSQL(CDate(MaxIntApplyDate), False) & "' ,AppliedInt = (select " & _
+                    strSql = " update " & strTemtblName & "  set Applieddate = null ,AppliedInt = (select " & _
                            "sum(crinterestamt) from " & strTemtblName & "  a where a.acno =" & strTemtblName & " .acno) "
                     ExecuteQuery(strSql, False, 180)
                 End If
@@ -325,9 +325,9 @@ Partial Public Class dIntCalc
                          " select min(auto),acno,'" & dtUserInputStDate.ToString(SQLDATEFORMAT(False)) & "' " & _
                          " as userinputstdate,'" & dtUserInputEndDate.ToString(SQLDATEFORMAT(False)) & "' as userinputenddate," & _
                          "'" & dtUserInputStDate.ToString(SQLDATEFORMAT(False)) & "' as intfromdate, " & _
-                         " '" & dtUserInputStDate.ToString(SQLDATEFORMAT(False)) & "' as inttodate, isnull(min(crpattern),0)," & _
+                         " '" & dtUserInputEndDate.ToString(SQLDATEFORMAT(False)) & "' as inttodate, isnull(min(crpattern),0)," & _
                          "max(Trndate) as Productdate,month(min(trndate)) as monthid,0 as drawingpower," & _
-                         "sum(closingbalance) as crproduct,min(crrate) as crrate, " & _
+                         "sum(closingbalance * days) as crproduct,min(crrate) as crrate, " & _
                          "  IsNull(sum(crinterestamt),0) as  crinterestamt,0 as drproduct, " & _
                          " 0 as drrate,0 as drinterestamt,0 as agclgproduct,0 as AgClgRate, " & _
                          " 0 as AgClgInterestAmt,0 as PnlProduct,0 as PnlRate,0 as PnlInterestAmt, " & _
