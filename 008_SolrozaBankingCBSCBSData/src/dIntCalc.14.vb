@@ -76,6 +76,7 @@ Partial Public Class dIntCalc
                 "(select acno,  dbo.roundoff(sum(CrInterestAmt),min(crinterestroundoff)) as newcrinterest   from " & strTempTblName & " si group by si.acno) a where am.acno =a.acno "
                 ExecuteQuery(strSQL, False, 180)
             End If
+            UpdateSBIntInAcMastDaily = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateSBIntInAcMastDaily", gModuleName, True)
         End Try
@@ -162,8 +163,6 @@ Partial Public Class dIntCalc
             Return GetDataAdapter
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDataAdapter", gModuleName, True)
-        Finally
-            GetDataAdapter = Nothing
         End Try
     End Function
     ''' <summary>
