@@ -251,6 +251,8 @@ Partial Public Class dIntCalc
                 mPatternList = mPatternList & ")"
             ElseIf mBound = 0 Then
                 mPatternList = "(" & FormatPatternCode(pPatternId(0)) & ")"
+            Else
+                mPatternList = "(NULL)"
             End If
 
             mSql = dbHelper.GetSelectQuery("CreditRatePattern")
