@@ -42,7 +42,7 @@ Partial Public Class dIntCalc
                     & "NVL(a.DrInterest,0) +  " _
                     & "NVL(a.FLDSIQInterest,0) + " _
                     & "NVL(a.AgclgInterest,0) as Amount ,  " _
-                    & "'" & CDate(pApplydate).ToString(SQLDATEFORMAT(False), usCulture) & "' + NVL(a.IntGracePrd,0)  as EffDate "
+                    & "CAST('" & CDate(pApplydate).ToString(SQLDATEFORMAT(False), usCulture) & "' AS DATE) + NVL(a.IntGracePrd,0)  as EffDate "
                 strQuery = strQuery & " , 0 as NPAstatus, 0 as status, " _
                     & "NVL(a.penalinterest,0) as penalinterest,a.BranchCode  "
                 strQuery = strQuery _
@@ -406,6 +406,7 @@ Partial Public Class dIntCalc
                 gSQLString = gSQLString & " and reportdesc='" & pReportDesc.Replace("'", "''") & "'"
             End If
             ExecuteQuery(gSQLString, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteExistHistCalcRecord", gModuleName, True)
 
