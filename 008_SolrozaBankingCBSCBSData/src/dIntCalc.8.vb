@@ -22,15 +22,15 @@ Partial Public Class dIntCalc
                 ' inline1 gathers the candidate balances: the closing balance on the first day,
                 ' plus opening and closing balances from the second day through the last. The
                 ' opening balance of the first day is left out. These dd-MMM-yyyy literals use the
-                ' current thread culture, while the rest of the query uses usCulture.
+                ' usCulture, as the rest of the query does.
                 strSQLInline1 = " with inline1 as ( select acno,closingBalance as balance  from balances b" _
-                              & " where trndate  between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString("dd-MMM-yyyy") & "' and '" & dtMaxProdDay.ToString("dd-MMM-yyyy") & "'" _
+                              & " where trndate  between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString("dd-MMM-yyyy", usCulture) & "' and '" & dtMaxProdDay.ToString("dd-MMM-yyyy", usCulture) & "'" _
                               & " and  b.acno  between " & dblFromAcno & "  and " & dblToAcno _
-                              & " union all  select acno,openingbalance as balance  from balances b where trndate between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString("dd-MMM-yyyy") & "' and '" & dtMaxProdDay.ToString("dd-MMM-yyyy") & "'" _
+                              & " union all  select acno,openingbalance as balance  from balances b where trndate between '" & DateAdd(DateInterval.Day, 1, dtMinProdDay).ToString("dd-MMM-yyyy", usCulture) & "' and '" & dtMaxProdDay.ToString("dd-MMM-yyyy", usCulture) & "'" _
                               & " and b.acno   between " & dblFromAcno & "  and " & dblToAcno _
-                              & " union  all select acno,closingBalance as balance from balances b where trndate = '" & dtMinProdDay.ToString("dd-MMM-yyyy") & "' and  b.acno between " & dblFromAcno & "  and " & dblToAcno & " ), " _
+                              & " union  all select acno,closingBalance as balance from balances b where trndate = '" & dtMinProdDay.ToString("dd-MMM-yyyy", usCulture) & "' and  b.acno between " & dblFromAcno & "  and " & dblToAcno & " ), " _
                               & " inline2 as (select acno,openingbalance from balances b " _
-                              & " where b.acno between " & dblFromAcno & "  and " & dblToAcno & " and  b.trndate > '" & dtMaxProdDay.ToString("dd-MMM-yyyy") & "' order by b.trndate) "
+                              & " where b.acno between " & dblFromAcno & "  and " & dblToAcno & " and  b.trndate > '" & dtMaxProdDay.ToString("dd-MMM-yyyy", usCulture) & "' order by b.trndate) "
 
                 ' Slabs are tested in order, so amount1 must not exceed amount2. With amount1
                 ' 10000 and amount2 100000, a crProduct of 5000 gets rate1, 50000 gets rate2, and
@@ -68,8 +68,8 @@ Partial Public Class dIntCalc
                   & " ,creditratepattern c " _
                   & " where a.acno =am.acno " _
                   & " and  am.crpattern=c.code(+)" _
-                  & " and  c.startingdate <=  '" & dtMinProdDay.ToString(SQLDATEFORMAT(False), usCulture) & "'" _
-                  & " and c.endingdate >= '" & dtMaxProdDay.ToString(SQLDATEFORMAT(False), usCulture) & "'"
+                  & " and  c.startingdate(+) <=  '" & dtMinProdDay.ToString(SQLDATEFORMAT(False), usCulture) & "'" _
+                  & " and c.endingdate(+) >= '" & dtMaxProdDay.ToString(SQLDATEFORMAT(False), usCulture) & "'"
             Else '2016-11-03
                 ' This uses the same minimum-balance fallback as the Oracle branch, written as
                 ' correlated subqueries. top 1 with ORDER BY trndate takes the earliest row after
