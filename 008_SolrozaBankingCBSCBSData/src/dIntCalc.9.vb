@@ -196,6 +196,8 @@ Partial Public Class dIntCalc
                 ExecuteQuery(strSql, False, 180)
             End If
 
+            Return True
+
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateSBIntInAcMast", gModuleName, True)
         End Try
@@ -225,11 +227,13 @@ Partial Public Class dIntCalc
                        " acno in(select acno from accounts where acno between " & pFromAcno & " and " & pToAcno & " and status <> 9 )  and crinterestappldate < IntToDate"
                 ExecuteQuery(sSQLQuery, True, 180)
             End If
-            If pIsCredit = True Then
+            If pIsAgClg = True Then
                 sSQLQuery = " update accountmaster set agclginterestappldate = IntToDate where acno between " & pFromAcno & " and " & pToAcno & " and " & _
                         " acno in(select acno from accounts where acno between " & pFromAcno & " and " & pToAcno & " and status <> 9 )  and agclginterestappldate < IntToDate "
                 ExecuteQuery(sSQLQuery, True, 180)
             End If
+
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateAccountmasterForIntApplyDate", gModuleName, True)
