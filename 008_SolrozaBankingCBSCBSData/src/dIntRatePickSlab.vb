@@ -91,7 +91,7 @@ Public Class dIntRatePickSlab
                 sSql &= " where FKSlab like '%" & Replace(Mid(pCode, 6), "'", "''") & "'  and " & pCurAmt & " between SlabFrom and SlabTo " & _
                         " and b.FkCode = Left(a.PkLmtSlab, 5) " & _
                         " and '" & GetDateStringForSQL(pForDate, False) & "'  between EffFromdate and EffToDate " & _
-                        " and a.defaultplrpattern = c.plrno "
+                        " and a.defaultplrpattern = c.plrno Order By a.Auto "
 
             ElseIf DBType = DataBaseTypeEnum.ORACLE Then
 
