@@ -87,7 +87,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                                      "from  InterBranchGLPLTransfer I Left Outer Join Users U On I.EntryOpr = U.Code " +
                                     "Left Outer Join Users U1 On I.CrAckOpr = U1.Code Left Outer Join Users U2 On I.DrAckOpr = U2.Code  " +
                                     ", Accounts A1, Accounts A2 " +
-                                    "where I.EntryOpr = U.Code  and I.DebitAcNo=A1.AcNo " +
+                                    "where I.DebitAcNo=A1.AcNo " +
                                     "and I.CreditAcNo=A2.AcNo  and I.Authorised=1 " +
                                     "and I.Status=0 and ((I.CrBranchCode=" & pBranchCode & " and I.IsCrAcknowledged=0) " +
                                     "OR (I.DrBranchCode=" & pBranchCode & " and I.IsDrAcknowledged=0))")
