@@ -56,9 +56,9 @@ Public Class dInterestCalFreqPara
 
     Public Function DeleteRecord(ByVal AcType As Long, ByVal CurrencyCode As String) As Boolean
         Try
-            ' Here the column is not upper-cased, so only rows stored in upper case match. Returns
+            ' The column is upper-cased here too, so stored case does not matter. Returns
             ' True only when ExecuteQuery reports a nonzero result.
-            If ExecuteQuery("Delete from INTERESTCALCFREQPARA where AcType = " & AcType & " and CurrencyCode = '" & CStr(CurrencyCode & "").Trim.ToUpper().Replace("'", "''") & "' ", True, 180S) <> 0 Then
+            If ExecuteQuery("Delete from INTERESTCALCFREQPARA where AcType = " & AcType & " and Upper(CurrencyCode) = '" & CStr(CurrencyCode & "").Trim.ToUpper().Replace("'", "''") & "' ", True, 180S) <> 0 Then
                 Return True
             End If
             Return False
