@@ -363,6 +363,7 @@ Public Class dInterestMaster
 
 
             Me.ExecuteQuery(sQuery, True, 180S)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertRecordThruIntApplication", gModuleName, True)
 
