@@ -60,7 +60,7 @@ Public Class dInwClgSignVerify
 
         Try
             ' This lists daily transactions that have no INWCLGSIGNVERIFY row for the same auto
-            ' and trndate, so a transaction drops off the list once its verify row is saved. The
+            ' trndate and branch, so a transaction drops off the list once its verify row is saved. The
             ' account join matches acno, branch, actype and currency (case-insensitive).
             sqlStr = " select d.auto, d.acno ,a.name,d.Amount,d.currencyCOde,d.ChequeNumber,d.ChequeDate, u.Alphacode as Opr ,u1.Alphacode as Spr ,o.descr,a.CustomerNumber " & _
                      " from DailyTransactions d left Outer Join Users u " & _
@@ -70,7 +70,7 @@ Public Class dInwClgSignVerify
                      " where " & GetIsNullForSQL() & "(d.status,0) = 0 and d.type < 26 " & _
                      " and d.acno = a.acno and d.BranchCode = a.BranchCode and d.actype = a.actype and UPPER(d.CurrencyCode) = UPPER(a.currencyCode) " & _
                      " and d.crdr = 5 and d.VoucherTakenFrom = 31 " & _
-                     " and d.auto not in (select  auto from inwclgsignverify where trndate =  d.trndate) "
+                     " and d.auto not in (select  auto from inwclgsignverify where trndate =  d.trndate and BranchCode = d.BranchCode) "
             ' With the flag set, accounts of branches whose service branch is pBranchCode are
             ' listed too.
             If blnIsCityClearingThroughServBr = True Then
