@@ -177,7 +177,7 @@ Public Class dJointNames
         Try
             Dim rs As DataTable
             Dim strSql As String
-            strSql = "select AcNo,Name,CustNo,BirthDate  "
+            strSql = "select AcNo,Name,CustNo  "
             If mShowSecondDate = True Then
                 ' Replaces the birth date with the matching RegionDateMst date. If nothing
                 ' matches, the subquery gives NULL.
