@@ -49,9 +49,9 @@ Public Class dKYCDetails
                 intCustID = runNum
                 blnFlag = CustIDExists(intCustID)
             End While
-            ' Returns one less than the first free number. Example: if 500 is the first number
-            ' with no customer, 499 is returned.
-            lngRetVal = intCustID - 1
+            ' Returns the first free number. Example: if 500 is the first number
+            ' with no customer, 500 is returned.
+            lngRetVal = intCustID
             lngLastCode = lngRetVal
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetNextCustomerNo", gModuleName, True)
