@@ -29,12 +29,13 @@ Public Class dLateIntLog
                 ' The key comes from the SEQ_LateIntLog sequence only on Oracle. On SQL Server,
                 ' Auto is left as the row holds it.
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    ' Only the first row is checked and numbered. Any further added rows keep
-                    ' whatever Auto they hold.
-                    If rs.Rows(0).RowState = DataRowState.Added Then
-                        lgAuto = GetNextSequenceValue("SEQ_LateIntLog")
-                        rs.Rows(0)("Auto") = lgAuto
-                    End If
+                    ' Every added row is checked and numbered from the sequence.
+                    For Each dr As DataRow In rs.Rows
+                        If dr.RowState = DataRowState.Added Then
+                            lgAuto = GetNextSequenceValue("SEQ_LateIntLog")
+                            dr("Auto") = lgAuto
+                        End If
+                    Next
                 End If
             End If
             Return UpdateDataTable(rs, True)
