@@ -1,5 +1,6 @@
 Option Strict Off
 Option Explicit On
+Imports System.Collections.Generic
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Class dLimit
        Inherits DataCommon
@@ -91,11 +92,19 @@ Public Class dLimit
        Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
            Try
                Dim row As DataRow
+               Dim lastNo As New Dictionary(Of Double, Short)
+               Dim iNo As Short
                For Each row In rs.Rows
                    If row.RowState = DataRowState.Added Then
                        ' Only added rows are numbered; existing rows keep their LimitNumber. The
-                       ' number comes from rows already saved for the account.
-                       row.Item("LimitNumber") = GetNextLimitNo(row.Item("AcNo"))
+                       ' number comes from rows already saved for the account and from rows
+                       ' numbered earlier in this call.
+                       iNo = GetNextLimitNo(row.Item("AcNo"))
+                       If lastNo.ContainsKey(CDbl(row.Item("AcNo"))) AndAlso lastNo(CDbl(row.Item("AcNo"))) >= iNo Then
+                           iNo = CShort(lastNo(CDbl(row.Item("AcNo"))) + 1)
+                       End If
+                       lastNo(CDbl(row.Item("AcNo"))) = iNo
+                       row.Item("LimitNumber") = iNo
                    End If
                Next
                Return UpdateDataTable(rs, True)
@@ -339,12 +348,12 @@ Public Class dLimit
                              "from Limit l where acno=" & AcNo & strLmtRDateChk & " and IsNull(status,0)<>9 and l.authorised=0"
                If DBType = DataBaseTypeEnum.Oracle Then
                    strQuery = "select nvl(sum(amount),0) as totlmt," & _
-                               "nvl(sum(drawingpower),0)-nvl(sum((select nvl(sum(frozenamount),0) from frozenlimit f where f.acno=" & AcNo & _
+                               "nvl(sum(drawingpower),0)-nvl(max((select nvl(sum(frozenamount),0) from frozenlimit f where f.acno=" & AcNo & _
                                " and '" & CDate(WorkingDate).ToString(SQLDATEFORMAT(False)) & "'  between f.frozenfrom and f.frozenupto and f.authorised=1 and nvl(f.status,0)<>9)),0) as totdp," & _
                                " sum(stockvalue) as totstock," & _
-                               " nvl(sum((select nvl(sum(insuranceamount),0) from insurancemaster i where" & _
+                               " nvl(max((select nvl(sum(insuranceamount),0) from insurancemaster i where" & _
                                " acno=" & AcNo & " and nvl(i.status,0)<>9 and i.renewaldate is not null and" & _
-                               " i.renewaldate>='" & WorkingDate & "')),0)," & _
+                               " i.renewaldate>='" & CDate(WorkingDate).ToString(SQLDATEFORMAT(False)) & "')),0)," & _
                                "min(renewaldate) as lmtrendt," & _
                                " min(docrenewaldate) as docrendt," & _
                                " min(sanctiondate) as lmtsancdt,min(stockrenewaldate) as stkrendt" & _
