@@ -105,6 +105,7 @@ Public Class dLoanCollectionRecovery
             'a newly-uploaded list.
             sQuery = "Update " & pTableName & " set BatchId=Auto where (BatchId is null or BatchId = 0) and Auto=" & pAuto
             ExecuteQuery(sQuery, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "MarkAssignment", gModuleName, True)
         End Try
@@ -133,6 +134,7 @@ Public Class dLoanCollectionRecovery
 
             sQuery = "Update " & pTableName & " Set Status=12 where Auto=" & pAuto & " and Status=2"
             ExecuteQuery(sQuery, True, 180)
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "MarkReAssignment", gModuleName, True)
