@@ -111,7 +111,7 @@ Public Class dLoanDepositPara
                        "from loandetails l inner join accounts a on l.acno =a.acno " & _
                        "inner join accounttype at on a.actype=at.code and a.currencycode =at.currencycode    " & _
                        "inner join accountmaster am on a.acno =am.acno  " & _
-                       "where   isnull(installmenttype,0) = 0 And a.status <> 9 And isnull(l.recprinciple, 0) > isnull(l.dueprinciple, 0)  And isnull(l.dueinterest, 0) > isnull(l.recinterest, 0) and  (isnull(l.recprinciple,0) - isnull(l.dueprinciple,0) ) <(isnull(l.dueinterest,0) - isnull(l.recinterest,0)) and isnull(at.IsPrincipleAdjToInt,0) =1   " & _
+                       "where   isnull(installmenttype,0) = 0 And isnull(a.status,0) <> 9 And isnull(l.recprinciple, 0) > isnull(l.dueprinciple, 0)  And isnull(l.dueinterest, 0) > isnull(l.recinterest, 0) and  (isnull(l.recprinciple,0) - isnull(l.dueprinciple,0) ) <(isnull(l.dueinterest,0) - isnull(l.recinterest,0)) and isnull(at.IsPrincipleAdjToInt,0) =1   " & _
                        " and isnull(am.interestinddr,0) =0  "
                 ExecuteQuery(sSql, True, 3 * 60)
 
