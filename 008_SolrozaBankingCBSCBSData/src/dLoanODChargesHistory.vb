@@ -69,7 +69,7 @@ Public Class dLoanODChargesHistory
                   " and a.branchcode between " & pFromBranch & " and " & pToBranch & " and a.acno = o.acno " & _
                   "And a.basetype = 5 And nvl(a.status,0) <> 9 And a.authorised = 0 " & _
                   "and o.trndate = '" & GetDateStringForSQL(TrnDate, False) & "' " & _
-                  "and nvl((select max(LastApplyDate) from LoanODChargesHistory where acno=a.acno),a.openingdate) - o.NextInstDate > o.InstFrequency order by o.acno  "
+                  "and o.NextInstDate - nvl((select max(LastApplyDate) from LoanODChargesHistory where acno=a.acno),a.openingdate) > o.InstFrequency order by o.acno  "
             Else
 
 
