@@ -93,6 +93,7 @@ Public Class dLoanPreCloser
     Public Function UpdateBookingStatus(ByVal pAutoNo As Integer, ByVal pPostingStatus As Short) As Boolean
         Try
             ExecuteQuery("Update LoanPrecloser set PostingStatus=" & pPostingStatus & " where Auto=" & pAutoNo, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateBookingStatus", gModuleName, True)
         End Try
@@ -105,6 +106,7 @@ Public Class dLoanPreCloser
         Try
             ExecuteQuery("Update LoanPrecloser set PostingStatus=3,RefDailyAutoNo=" & pDailyAuto & ",TrnDate='" & GetDateStringForSQL(pDailyTrnDate, False) & "' " & _
                          " where Auto=" & pAuto, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateBookingReleaseStatus", gModuleName, True)
         End Try
