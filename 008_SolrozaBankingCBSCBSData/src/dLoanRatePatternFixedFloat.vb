@@ -94,7 +94,7 @@ Public Class dLoanRatePatternFixedFloat
     Public Function GetList() As DataTable
         Dim dt As DataTable = Nothing
         Try
-            Dim sSql As String = String.Format("SELECT * FROM {0} ORDER BY Code", TableName)
+            Dim sSql As String = String.Format("SELECT * FROM {0} ORDER BY Code", "LoanRatePatternFixedFloat")
             dt = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName, True)
