@@ -298,11 +298,11 @@ Public Class dLoanRebate
             ExecuteQuery(StrSQL, False, 180)
 
             If DBType = DataBaseTypeEnum.Oracle Then
-                StrSQL = "Create Table " & tblRebate2 & " as select b.auto,b.LastDtRec,b.IntApplyDate, 0 as InterestPaidRegular,b.Amount,b.AmountRec" & _
+                StrSQL = "Create Table " & tblRebate2 & " as select b.auto,b.acno,b.LastDtRec,b.IntApplyDate, 0 as InterestPaidRegular,b.Amount,b.AmountRec" & _
                          "   from interestmaster b," & tblRebate & " t where b.acno = t.acno  and b.IntApplyDate <= '" & _
                          CDate(mEndDate).ToString(SQLDATEFORMAT(False)) & "' "
             Else
-                StrSQL = "select b.auto,b.LastDtRec,b.IntApplyDate, 0 as InterestPaidRegular,b.Amount,b.AmountRec" & _
+                StrSQL = "select b.auto,b.acno,b.LastDtRec,b.IntApplyDate, 0 as InterestPaidRegular,b.Amount,b.AmountRec" & _
                          " into " & tblRebate2 & " from interestmaster b," & tblRebate & " t where b.acno = t.acno  and b.IntApplyDate <= '" & _
                          CDate(mEndDate).ToString(SQLDATEFORMAT(False)) & "' "
             End If
