@@ -33,12 +33,18 @@ Public Class dLoanRepaymentsSchedule
 
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim rw As DataRow
+        Dim mNextSerial As New System.Collections.Generic.Dictionary(Of Double, Integer)
         Try
             For Each rw In rs.Rows
                 If rw.RowState = DataRowState.Added Then
                     ' Only Added rows are numbered, from the stored maximum for their account plus
                     ' one. Existing rows keep their serial.
-                    rw("SerialNo") = GetNextSerialNo(rw("AcNo"))
+                    If mNextSerial.ContainsKey(CDbl(rw("AcNo"))) Then
+                        mNextSerial(CDbl(rw("AcNo"))) += 1
+                    Else
+                        mNextSerial(CDbl(rw("AcNo"))) = GetNextSerialNo(rw("AcNo"))
+                    End If
+                    rw("SerialNo") = mNextSerial(CDbl(rw("AcNo")))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
@@ -247,9 +253,9 @@ ExpErr:
                     mAdjInstAmt = System.Math.Abs(-Pmt(Val(mIntRate) / 1200, mBusyInstNo, CDbl(mOutstandingPrin), 0))
                 Else
                     mAdjInstAmt = mInstAmt
-                    ' NPer returns a fractional count. Assigning it to the Integer rounds to the
-                    ' nearest whole number, so 7.4 becomes 7 and 7.6 becomes 8.
-                    mBusyInstNo = NPer((mIntRate / 1200), CDbl(-mInstAmt), CDbl(mOutstandingPrin), 0)
+                    ' NPer returns a fractional count. Any fraction adds one more instalment, so
+                    ' 7.4 and 7.6 both become 8.
+                    mBusyInstNo = Math.Ceiling(NPer((mIntRate / 1200), CDbl(-mInstAmt), CDbl(mOutstandingPrin), 0))
                 End If
             End If
             mTable = InitNewSchdTable()
@@ -275,13 +281,13 @@ ExpErr:
                     ' one month, 90 is three), and anything else is added as days. A non-zero Mod
                     ' counts as True.
                     If mInstFrequency Mod 30 Then
-                        ' Each date is built from the previous row, not from the first date. A
-                        ' month-end clipped by DateAdd would therefore carry forward: 31-Jan plus
-                        ' one month gives 28-Feb, and the next step gives 28-Mar. The checks below
-                        ' put the original day back.
+                        ' Day steps build on the previous row. Month steps count from the first
+                        ' date, so a day clipped in a short month is not carried forward: 31-Jan
+                        ' plus one month gives 28-Feb, and plus two months gives 31-Mar. The
+                        ' checks below put a 30th or 31st back where needed.
                         mRow(1) = DateAdd("d", mInstFrequency, mTable.Rows(mInstNo - 2)(1))
                     Else
-                        mRow(1) = DateAdd("m", (mInstFrequency / 30), mTable.Rows(mInstNo - 2)(1))
+                        mRow(1) = DateAdd("m", (mInstFrequency / 30) * (mInstNo - 1), mTable.Rows(0)(1))
                     End If
                     mMonth = CDate(mRow(1)).Month
                     If mMonth = 4 Or mMonth = 6 Or mMonth = 9 Or mMonth = 11 Then
@@ -297,22 +303,21 @@ ExpErr:
                     End If
                 End If
                 mRow(2) = mAdjInstAmt
-                ' For type 0, DuePrin starts at the first instalment amount and grows by mInstAmt
+                ' For type 0, DuePrin starts at the first instalment amount and grows by it
                 ' each row. For type 1 it is the principal left after each instalment.
                 If mInstSkip = 0 Then
                     If mInstNo = 1 Then
                         mRow(3) = mAdjInstAmt
                     Else
-                        mRow(3) = mTable.Rows(mInstNo - 2)(3) + mInstAmt
+                        mRow(3) = mTable.Rows(mInstNo - 2)(3) + mAdjInstAmt
                     End If
                 Else
                     If mInstNo = 1 Then
-                        mRow(3) = mOutstandingPrin - mInstAmt
+                        mRow(3) = mOutstandingPrin - mAdjInstAmt
                     Else
-                        mRow(3) = mTable.Rows(mInstNo - 2)(3) - mInstAmt
+                        mRow(3) = mTable.Rows(mInstNo - 2)(3) - mAdjInstAmt
                         If mRow(3) <= 0 Then
                             mRow(3) = "0.00"
-                            Exit For
                         End If
                     End If
                 End If
@@ -323,6 +328,7 @@ ExpErr:
                 mRow("InstType") = mInstSkip
                 mRow("TotalInst") = mBusyInstNo
                 mTable.Rows.Add(mRow)
+                If mInstSkip <> 0 AndAlso mRow(3) = 0 Then Exit For
             Next mInstNo
             mRetTable = mTable
 
@@ -472,7 +478,7 @@ ExpExit:
             mIntRate = dtNewSchd.Rows(0)("IntRate")
 
             For mInstNo = 0 To (dtNewSchd.Rows.Count - 1)
-                If Val(.Rows(mCntr)("SerialNo")) < Val(dtNewSchd.Rows(mInstNo)("Sr")) Then
+                If mCntr >= .Rows.Count OrElse Val(.Rows(mCntr)("SerialNo")) < Val(dtNewSchd.Rows(mInstNo)("Sr")) Then
                     mRow = .NewRow
                     .Rows.Add(mRow)
                     mRow("BranchCode") = gBranchCode(pAcno)
@@ -533,6 +539,7 @@ ExpExit:
                 UpdateDataTable(dtSchd2)
             Next mInstNo
         End With
+        UpdateNewSchd = True
     End Function
 
     Public Function UpdatePaidDate(ByVal AcNo As Decimal, ByVal SrNo As Integer, ByVal PaidDate As Object) As Boolean
@@ -729,23 +736,23 @@ ExpExit:
                     ' transaction number.
                     objSQL.Append(" Values(" & branchCode & "," & acNo & ",maxSrNo,'" & GetDateStringForSQL(trnDate, False) & "'," & amount & "," & balanceInstAmt & ",0,0,0,0," & opr & ",0," & trnAuto & ");")
 
-                    objSQL.Append(" Declare BalInstAmt int,RePayGen int; ")
+                    objSQL.Append(" Declare BalInstAmt number; RePayGen int; begin ")
                     ' A non-borrowing transaction is matched by acno with crdr 6. A borrowing one
                     ' is matched by BorrowerAcno with crdr 3.
                     objSQL.Append(" select nvl(BalanceInstAmt,0)- " & amount & "  into BalInstAmt from cfatransactions where acno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=6 and isborrowingTrn=0; ")
                     ' RePayGenerete becomes 1 only when the balance left reaches exactly zero.
-                    objSQL.Append(" select (case BalInstAmt when 0 then 1 else 0 end) into RePayGen ")
-                    objSQL.Append(" update cfatransactions set BalanceInstAmt=BalInstAmt,RePayGenerete=RePayGen where acno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=6 and isborrowingTrn=0 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'; end;")
+                    objSQL.Append(" select (case BalInstAmt when 0 then 1 else 0 end) into RePayGen from dual; ")
+                    objSQL.Append(" update cfatransactions set BalanceInstAmt=BalInstAmt,RePayGenerete=RePayGen where acno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=6 and isborrowingTrn=0 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'; end; end;")
                 Else
-                    objSQL.Append("Declare maxSrNo int; ")
+                    objSQL.Append("Declare maxSrNo int; begin ")
                     objSQL.Append("select nvl(max(serialno),0) +1 into maxSrNo from loanrepaymentsschedule where acno=" & acNo & "; ")
                     objSQL.Append(" insert into loanrepaymentsschedule(BranchCode,AcNo,SerialNo,InstalmentDate,Amount,BalancePrincipal,CreditAmount,InstalmentType,Interest,ActiveIndicator,Operator,Status,IntAppAmt) ")
                     objSQL.Append(" Values(" & branchCode & "," & acNo & ",maxSrNo,'" & GetDateStringForSQL(trnDate, False) & "'," & amount & "," & balanceInstAmt & ",0,0,0,0," & opr & ",0," & trnAuto & ");")
 
-                    objSQL.Append(" Declare BalInstAmt int,RePayGen int; ")
+                    objSQL.Append(" Declare BalInstAmt number; RePayGen int; begin ")
                     objSQL.Append(" select nvl(BalanceInstAmt,0)-" & amount & " into BalInstAmt from cfatransactions where BorrowerAcno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=3 and isborrowingTrn=1; ")
-                    objSQL.Append(" select (case BalInstAmt when 0 then 1 else 0 end) into RePayGen  ")
-                    objSQL.Append(" update cfatransactions set BalanceInstAmt=@BalInstAmt,RePayGenerete=@RePayGen where BorrowerAcno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=3 and isborrowingTrn=1 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'; End;")
+                    objSQL.Append(" select (case BalInstAmt when 0 then 1 else 0 end) into RePayGen from dual; ")
+                    objSQL.Append(" update cfatransactions set BalanceInstAmt=BalInstAmt,RePayGenerete=RePayGen where BorrowerAcno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=3 and isborrowingTrn=1 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'; end; End;")
                 End If
             Else
                 If mIsBorrowingTrn = 0 Then
@@ -754,7 +761,7 @@ ExpExit:
                     objSQL.Append(" insert into loanrepaymentsschedule(BranchCode,AcNo,SerialNo,InstalmentDate,Amount,BalancePrincipal,CreditAmount,InstalmentType,Interest,ActiveIndicator,Operator,Status,IntAppAmt) ")
                     objSQL.Append(" Values(" & branchCode & "," & acNo & ",@maxSrNo,'" & GetDateStringForSQL(trnDate, False) & "'," & amount & "," & balanceInstAmt & ",0,0,0,0," & opr & ",0," & trnAuto & ");")
 
-                    objSQL.Append(" Declare @BalInstAmt bigint,@RePayGen tinyint; ")
+                    objSQL.Append(" Declare @BalInstAmt money,@RePayGen tinyint; ")
                     objSQL.Append(" select @BalInstAmt=isnull(BalanceInstAmt,0)-" & amount & "  from cfatransactions where acno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=6 and isborrowingTrn=0; ")
                     objSQL.Append(" select @RePayGen = (case @BalInstAmt when 0 then 1 else 0 end) ")
                     objSQL.Append(" update cfatransactions set BalanceInstAmt=@BalInstAmt,RePayGenerete=@RePayGen where acno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=6 and isborrowingTrn=0 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'")
@@ -764,7 +771,7 @@ ExpExit:
                     objSQL.Append(" insert into loanrepaymentsschedule(BranchCode,AcNo,SerialNo,InstalmentDate,Amount,BalancePrincipal,CreditAmount,InstalmentType,Interest,ActiveIndicator,Operator,Status,IntAppAmt) ")
                     objSQL.Append(" Values(" & branchCode & "," & acNo & ",@maxSrNo,'" & GetDateStringForSQL(trnDate, False) & "'," & amount & "," & balanceInstAmt & ",0,0,0,0," & opr & ",0," & trnAuto & ");")
 
-                    objSQL.Append(" Declare @BalInstAmt bigint,@RePayGen tinyint; ")
+                    objSQL.Append(" Declare @BalInstAmt money,@RePayGen tinyint; ")
                     objSQL.Append(" select @BalInstAmt=isnull(BalanceInstAmt,0)-" & amount & "  from cfatransactions where BorrowerAcno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=3 and isborrowingTrn=1; ")
                     objSQL.Append(" select @RePayGen = (case @BalInstAmt when 0 then 1 else 0 end) ")
                     objSQL.Append(" update cfatransactions set BalanceInstAmt=@BalInstAmt,RePayGenerete=@RePayGen where BorrowerAcno=" & acNo & " and trnAuto=" & trnAuto & " and crdr=3 and isborrowingTrn=1 and trndate='" & GetDateStringForSQL(iTrnDate, False) & "'")
@@ -853,10 +860,10 @@ ExpExit:
         Dim mUnderOverdue As Object
         Try
 
-            mQuery = "select COUNT(*) from loandetails where Acno = " & dblAcno & " and isnull(Overdue5,0) >0 "
+            mQuery = "select COUNT(*) from loandetails where Acno = " & dblAcno & " and " & GetIsNullForSQL() & "(Overdue5,0) >0 "
 
             mUnderOverdue = ExecuteScalar(mQuery, True)
-            If (IsDBNull(mUnderOverdue) = True) OrElse (IsNothing(mUnderOverdue) = True) Then
+            If (IsDBNull(mUnderOverdue) = True) OrElse (IsNothing(mUnderOverdue) = True) OrElse (CLng(mUnderOverdue) > 0) Then
                 IsValidForLoanRebate = False
                 GoTo ExpErr
             End If
@@ -865,7 +872,7 @@ ExpExit:
             " where Acno  = " & dblAcno & " and InstalmentDate < '" & GetDateStringForSQL(dtIntCalDate, False) & "' and PaymentDate > InstalmentDate"
 
             mUnderOverdue = ExecuteScalar(mQuery, True)
-            If (IsDBNull(mUnderOverdue) = True) OrElse (IsNothing(mUnderOverdue) = True) Then
+            If (IsDBNull(mUnderOverdue) = True) OrElse (IsNothing(mUnderOverdue) = True) OrElse (CLng(mUnderOverdue) > 0) Then
                 IsValidForLoanRebate = False
                 GoTo ExpErr
             End If
