@@ -46,13 +46,13 @@ Public Class dLockUnLockInterestRate
             If lockUnLock = 1 Then
                 ' Oracle has no TOP, so the row limit uses rownum and NVL stands in for IsNull.
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                    sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 and rownum <= 1 order by auto desc"
+                    sSelQry = "Select * From (Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 order by auto desc) where rownum <= 1"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)<>9 order by auto desc"
                 End If
             Else
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                    sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=0 and NVL(Authorised,0)=1 and rownum <= 1 order by auto desc"
+                    sSelQry = "Select * From (Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=0 and NVL(Authorised,0)=1 order by auto desc) where rownum <= 1"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)=0 and isnull(Authorised,0)=1 order by auto desc"
                 End If
@@ -73,7 +73,7 @@ Public Class dLockUnLockInterestRate
         Try
             Dim sSelQry As String
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and rownum <= 1 order by auto desc"
+                sSelQry = "Select * From (Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " order by auto desc) where rownum <= 1"
             Else
                 sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " order by auto desc"
             End If
@@ -84,21 +84,20 @@ Public Class dLockUnLockInterestRate
     End Function
     ''' <summary>
     ''' The database branches differ here. For locks, SQL Server needs status 0 while Oracle only
-    ''' excludes 9. For unlocks, SQL Server takes status 2 unauthorised while Oracle takes status 0
-    ''' authorised.
+    ''' excludes 9. For unlocks, both take status 2 unauthorised.
     ''' </summary>
     Public Overloads Function GetRecordByAcNoForAutho(ByVal pAcNo As Long, ByVal lockUnLock As Int16) As DataTable
         Try
             Dim sSelQry As String
             If lockUnLock = 1 Then
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                    sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 and NVL(Authorised,0)=0 and rownum <= 1 order by auto desc"
+                    sSelQry = "Select * From (Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)<>9 and NVL(Authorised,0)=0 order by auto desc) where rownum <= 1"
                 Else
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)=0 and isnull(Authorised,0)=0 order by auto desc"
                 End If
             Else
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                    sSelQry = "Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=0 and NVL(Authorised,0)=1 and rownum <= 1 order by auto desc"
+                    sSelQry = "Select * From (Select " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and NVL(status,0)=2 and NVL(Authorised,0)=0 order by auto desc) where rownum <= 1"
                 Else
                     'Here we are checking the status is 2 and authroised is 0 this is because,otherwise the data is not comming
                     sSelQry = "Select top 1 " & GetFieldNames(TableName) & " From LockUnLockInterestRate where AcNo= " & pAcNo & " and IsNull(status,0)=2 and isnull(Authorised,0)=0 order by auto desc"
