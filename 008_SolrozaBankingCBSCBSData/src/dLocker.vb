@@ -358,8 +358,8 @@ Public Class dLocker
 
             If DBType = DataBaseTypeEnum.Oracle Then
                 sSQL = "select l.acno, l.lockertype , l.Lockernumber, l.Rentduedate, a.customernumber, l.auto, " &
-                "(Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and NVL(C.CellNo,'')<>'' and C.ProviderID>0 and rownum <=1 ) as CellNo, " &
-                "(Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and NVL(C.CellNo,'')<>'' and C.ProviderID>0 and rownum <=1 ) as ProviderId " &
+                "(Select C.CellNo from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and TRIM(C.CellNo) is not null and C.ProviderID>0 and rownum <=1 ) as CellNo, " &
+                "(Select C.ProviderID from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = a.customernumber and TRIM(C.CellNo) is not null and C.ProviderID>0 and rownum <=1 ) as ProviderId " &
                 "from accounts a, Locker l  where a.acno=l.acno and a.status<>9 and NVL(a.Authorised,0)=0 and NVL(l.status,0)=1 and NVL(l.Authorised,0)=1  and " &
                 "Rentduedate between '" & GetDateStringForSQL(pDate, False) & "' and '" & GetDateStringForSQL(pWorkingDate, False) & "' " &
                 " and (LastAlertDate is null or LastAlertDate < '" & GetDateStringForSQL(pDate, False) & "') "
@@ -380,7 +380,7 @@ Public Class dLocker
                 Return True
             End If
 
-            If ST.Rows(0).IsNull("customernumber") OrElse ST.Rows(0).Item("customernumber") = 0 Then
+            If ST.Select("customernumber is not null and customernumber <> 0").Length = 0 Then
                 Return True
             End If
 
@@ -426,7 +426,7 @@ Public Class dLocker
             ' Alerts are saved before the lockers are stamped. When no row qualified, neither step
             ' runs and the result is still True.
             If AlertGenerated = True Then
-                dAlert.InsertUpdateRecord(AlertDT)
+                If Not dAlert.InsertUpdateRecord(AlertDT) Then Return False
 
                 ExecuteQuery("Update Locker set LastAlertDate='" & GetDateStringForSQL(pWorkingDate, False) & "' where auto in (" & sLockerAutos & ")", True, 180)
 
