@@ -129,6 +129,7 @@ Public Class dLockerBranchParameter
             ' HttpContext.Current is Nothing and this line throws.
             strSQL.Append("," & oldRent & "," & newRent & "," & oldPeriod & "," & newPeriod & "," & HttpContext.Current.Session("OperatorId") & ")")
             ExecuteQuery(strSQL.ToString, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateLockerAccountAndHistory", gModuleName, True)
         End Try
