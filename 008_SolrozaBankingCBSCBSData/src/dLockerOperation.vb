@@ -84,12 +84,13 @@ Public Class dLockerOperation
             Dim sSelQry As String = "Select InTime From LockerOperation Where Acno=" & pAcno & " And BranchCode=" & pBranchId & " And (OutTime Is Null Or InTime>OutTime)"
             rs = OpenDataTable(sSelQry, TableName, True)
             If rs.Rows.Count > 0 Then
+                coutInTime = rs.Rows(0)("InTime")
                 Return True
             Else
                 rs = Nothing
             End If
         Catch ex As Exception
-            Return False
+            Throw LANVOVEXError(ex, "IsLockerOpenForOperation", gModuleName, True)
         End Try
     End Function
 
