@@ -37,8 +37,8 @@ Public Class dLockerTypeChange
                 " Authorised,Operator,EntryDate,EntryNode) values " & _
                 " (" & branchCode & ",'" & Replace(oldLockerType, "'", "''") & "'," & lockerNumber & ",'" & Replace(newLockerType, "'", "''") & "',0," & operatorId & ", " & _
                 " '" & GetDateStringForSQL(entryDate, False) & "'," & entryNode & ")"
-            ' Any error from the insert is caught here and the function then returns False, the
-            ' same result as inserting no row.
+            ' Any error from the insert is passed on to the outer handler, so False means only
+            ' that no row was inserted.
             Try
                 If ExecuteQuery(lQuery, True, 180) > 0 Then
                     Return True
@@ -46,7 +46,7 @@ Public Class dLockerTypeChange
                     Return False
                 End If
             Catch ex As Exception
-
+                Throw
             End Try
 
 
