@@ -60,11 +60,20 @@ Public Class dLotMaster
 
 	Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
 		Try
+			Dim lastNo As New System.Collections.Generic.Dictionary(Of String, Integer)
 			For Each r As DataRow In rs.Rows
 				' Only rows in the Added state get a number, and they get it before the save.
 				' Modified rows keep their existing Auto.
 				If r.RowState = DataRowState.Added Then
-					r("auto") = GetNextLotNo(CInt(r("BranchCode")), r("LotDate"), CShort(r("ClgType")))
+					Dim k As String = CStr(r("BranchCode")) & "|" & GetDateStringForSQL(CDate(r("LotDate")), False) & "|" & CStr(r("ClgType"))
+					Dim n As Integer
+					If lastNo.TryGetValue(k, n) Then
+						n = n + 1
+					Else
+						n = GetNextLotNo(CInt(r("BranchCode")), r("LotDate"), CShort(r("ClgType")))
+					End If
+					lastNo(k) = n
+					r("auto") = n
 				End If
 			Next r
 
@@ -268,11 +277,13 @@ Public Class dLotMaster
 			If FLotNo <> 0 Then
 				sSql = " select l.branchcode,b.name,l.auto as lotno,totalrcds as totchqs, l.amount as totamt " & _
 				       " from LotMaster l,branchmaster b  where " & GetIsNullForSQL() & "(l.status,0)<>9 and b.code=l.branchcode and b.citycode=" & _
-				       CStr(cityCode) & " and l.auto between " & FLotNo & " and " & TLotNo & " order by l.auto"
+				       CStr(cityCode) & " and l.lotdate='" & GetDateStringForSQL(CDate(vrLotDate), False) & "' and l.clgtype=" & CStr(intClgTp) & _
+				       " and l.auto between " & FLotNo & " and " & TLotNo & " order by l.auto"
 			Else
 				sSql = " select l.branchcode,b.name,l.auto as lotno,totalrcds as totchqs,l.amount as totamt " & _
 				       " from LotMaster l,branchmaster b  where " & GetIsNullForSQL() & "(l.status,0)<>9 and b.code=l.branchcode and b.citycode=" & _
-				       CStr(cityCode) & " order by l.auto"
+				       CStr(cityCode) & " and l.lotdate='" & GetDateStringForSQL(CDate(vrLotDate), False) & "' and l.clgtype=" & CStr(intClgTp) & _
+				       " order by l.auto"
 			End If
 
 
