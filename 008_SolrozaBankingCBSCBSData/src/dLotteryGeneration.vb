@@ -104,7 +104,7 @@ Public Class dLotteryGeneration : Inherits DataCommon
             Else
                 ' The isprinted condition leaves tickets that are already printed alone, so their
                 ' first PrintDate is kept.
-                sSQL = "update lotterygeneration set isprinted=1,PrintDate='" & pWorkingDate.ToString(SQLDATEFORMAT) & "' " & _
+                sSQL = "update l set isprinted=1,PrintDate='" & pWorkingDate.ToString(SQLDATEFORMAT) & "' " & _
                        "from lotterygeneration l,accounts a " & _
                        "where l.acno=a.acno and l.fromdate='" & _
                        GetDateStringForSQL(pFromDate) & "' and l.todate='" & GetDateStringForSQL(pToDate) & _
