@@ -62,7 +62,7 @@ Public Class dMBUserMaster : Inherits DataCommon
             If InsertUpdateRecord = True Then
                 ' Only the first row's Status is checked. Status 8 or 9 clears WAPAllowed and
                 ' WAPPassword, as DeActivatePins does when it sets status 8.
-                If rs.Rows(0)("Status") = 8 Or rs.Rows(0)("Status") = 9 Then
+                If Not IsDBNull(rs.Rows(0)("Status")) AndAlso (rs.Rows(0)("Status") = 8 Or rs.Rows(0)("Status") = 9) Then
                     'De activate Customer WAP
                     ExecuteQuery("UPDATE Customer SET WAPAllowed = Null, WAPPassword=Null WHERE Code = " & rs.Rows(0)("CustId"), True, 180)
                 End If
