@@ -60,6 +60,8 @@ Public Class dMHCFDTDS
                 ' Rate and Amount are aliased to ITAXrate and limit, the same column names that
                 ' dITAXPattern.GetList returns.
                 sQuery = "select p.descr,cast(pl.rate as numeric(10,2)) as ITAXrate,pl.Code,convert(numeric(13,2),pl.Amount) as limit from incometax p,MHCFDTDS  pl where p.code=pl.code"
+            Else
+                sQuery = "select p.descr,cast(pl.rate as numeric(10,2)) as ITAXrate,pl.Code,cast(pl.Amount as numeric(13,2)) as limit from incometax p,MHCFDTDS  pl where p.code=pl.code"
             End If
             GetList = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
@@ -72,6 +74,8 @@ Public Class dMHCFDTDS
             If DBType <> EnumClass.DataBaseTypeEnum.Oracle Then
                 ' Same query as GetList: there is no authorised filter, so every row is listed.
                 sQuery = "select p.descr,cast(pl.rate as numeric(10,2)) as ITAXrate,pl.Code,convert(numeric(13,2),pl.Amount) as limit from incometax p,MHCFDTDS  pl where p.code=pl.code"
+            Else
+                sQuery = "select p.descr,cast(pl.rate as numeric(10,2)) as ITAXrate,pl.Code,cast(pl.Amount as numeric(13,2)) as limit from incometax p,MHCFDTDS  pl where p.code=pl.code"
             End If
             GetListForEdit = OpenDataTable(sQuery, TableName, True)
         Catch ex As Exception
