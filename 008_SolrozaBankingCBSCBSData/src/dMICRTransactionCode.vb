@@ -74,6 +74,7 @@ Public Class dMICRTransactionCode
     Public Function UpdateLastChequeNumberForBranch(pBranchId As Integer, pTrnCode As Short, pLastChqNo As Integer) As Boolean
         Try
             ExecuteQuery("Update micrtransactioncodeBr Set LastChequeNumber=" & pLastChqNo & " where BranchCode=" & pBranchId & " and TrnCode=" & pTrnCode, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateLastChequeNumberForBranch", gModuleName, True)
         End Try
