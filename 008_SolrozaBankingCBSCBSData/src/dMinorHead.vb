@@ -55,7 +55,7 @@ Public Class dMinorHead
         Try
             rs = OpenDataTable("select MinorHeadAllowed from GovtChallanMaster where challanno  =" & intChallanNo, "", True)
             If rs.Rows.Count > 0 Then
-                strMinorHead = rs.Rows(0)(0)
+                strMinorHead = Convert.ToString(rs.Rows(0)(0))
             Else
                 strMinorHead = ""
             End If
