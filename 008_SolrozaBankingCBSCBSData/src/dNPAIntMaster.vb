@@ -94,9 +94,9 @@ Public Class dNPAParameter
                 ' A nonzero PrimKey wins over NpCode. Both lookups return active rows only, and a
                 ' null STATUS counts as 0, so those rows are left out.
                 If PrimKey <> 0 Then
-                    strSql = "Select " & dbHelper.GetFieldNames(TableName) & " from NPAParameter where IsNull(STATUS,0) =1 AND auto  = " & PrimKey
+                    strSql = "Select " & dbHelper.GetFieldNames(TableName) & " from NPAParameter where COALESCE(STATUS,0) =1 AND auto  = " & PrimKey
                 Else
-                    strSql = "Select " & dbHelper.GetFieldNames(TableName) & " from NPAParameter where IsNull(STATUS,0) =1 AND code  = " & NpCode
+                    strSql = "Select " & dbHelper.GetFieldNames(TableName) & " from NPAParameter where COALESCE(STATUS,0) =1 AND code  = " & NpCode
                 End If
 
             Else
