@@ -69,14 +69,14 @@ Public Class dNewDate
             ' too. Either pass may run first without undoing the other.
             If DBType = DataBaseTypeEnum.Oracle Then
                 sqlStr = " update dailytransactions d set d.crdr = 6 " & _
-                  " Where d.auto in (select auto from fritranstrn f where d.branchcode = f.branchcode" & _
+                  " Where d.auto in (select auto from fritranstrn f where d.branchcode = f.branchcode and d.trndate = f.trndate" & _
                   " And f.CrDr = 3 " & _
                   " and UPPER(f.tokenid) = 'Y')" & _
                   " and d.crdr = 3"
             Else
                 sqlStr = " update dailytransactions set crdr = 6" & _
                           " from dailytransactions d, fritranstrn f" & _
-                          " Where d.branchcode = f.branchcode and d.Auto = f.Auto And f.CrDr = 3" & _
+                          " Where d.branchcode = f.branchcode and d.Auto = f.Auto and d.trndate = f.trndate And f.CrDr = 3" & _
                           " and d.crdr = 3 and f.tokenid = 'Y'"
             End If
             ExecuteQuery(sqlStr, True, TransactionTimeOut)
@@ -84,7 +84,7 @@ Public Class dNewDate
             If DBType = DataBaseTypeEnum.SQLSERVER Then
                 sqlStr = " update dailytransactions set crdr = 3 " & _
                         " from dailytransactions d, fritranstrn f " & _
-                        "  Where d.branchcode = f.branchcode and d.Auto = f.Auto" & _
+                        "  Where d.branchcode = f.branchcode and d.Auto = f.Auto and d.trndate = f.trndate" & _
                         " And f.CrDr = 6" & _
                         " and d.crdr = 6 " & _
                         " and f.tokenid = 'Y'"
@@ -93,7 +93,7 @@ Public Class dNewDate
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 sqlStr = " update dailytransactions d set d.crdr = 3 " & _
                         " Where d.auto in" & _
-                        " (select auto from  fritranstrn f where d.branchcode = f.branchcode" & _
+                        " (select auto from  fritranstrn f where d.branchcode = f.branchcode and d.trndate = f.trndate" & _
                         " And f.CrDr = 6 " & _
                         " and UPPER(f.tokenid) = 'Y') " & _
                         " and d.crdr = 6"
@@ -103,7 +103,10 @@ Public Class dNewDate
             sqlStr = " update dailytransactions set trndate = '" & _
                       GetDateStringForSQL(WorkingDate, False) & "', fritransindicator = 0, vouchertakenfrom = 195, valuedate = '" & _
                       GetDateStringForSQL(WorkingDate, False) & "',Authorised = 1, " & _
-            "scrollid = " & selectScroll & ", tdbatchnumber = " & batchnumber
+            "scrollid = " & selectScroll & ", tdbatchnumber = " & batchnumber & _
+            " where trndate = '" & GetDateStringForSQL(LastDate, False) & "' and exists (select 1 from fritranstrn f" & _
+            " where f.branchcode = dailytransactions.branchcode and f.auto = dailytransactions.auto" & _
+            " and f.tokenid = 'Y' and f.trndate = '" & GetDateStringForSQL(LastDate, False) & "')"
 
             ExecuteQuery(sqlStr, True, TransactionTimeOut)
 
@@ -191,7 +194,8 @@ Public Class dNewDate
                        "isnull(g.pendingclg, 0) from glpl g where accounts.acno = g.acno "
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 mSql = " update accounts a set a.openingbalance = (select " & _
-                        "nvl(g.clearbalance,0) + nvl(g.pendingclg,0) from glpl g where a.acno = g.acno )"
+                        "nvl(g.clearbalance,0) + nvl(g.pendingclg,0) from glpl g where a.acno = g.acno )" & _
+                        " where exists (select 1 from glpl g where a.acno = g.acno)"
             End If
             ' First pass: every account with a GLPL row gets opening = clearbalance + pendingclg,
             ' with nulls as 0. Example: 5000 + 200 = 5200.
@@ -203,12 +207,13 @@ Public Class dNewDate
                         " from accountmaster g where accounts.acno = g.acno "
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 mSql = " update accounts a set a.openingbalance = (select NVL(g.clearbalance, 0) + NVL(g.pendingclg, 0) + " & _
-                       "NVL(g.penalaccumulatedint, 0) + NVL(g.accumulatedint, 0) from accountmaster g where a.acno = g.acno )"
+                       "NVL(g.penalaccumulatedint, 0) + NVL(g.accumulatedint, 0) from accountmaster g where a.acno = g.acno )" & _
+                       " where exists (select 1 from accountmaster g where a.acno = g.acno)"
             End If
             ' Second pass, for accounts with an accountmaster row, also adds penal and ordinary
-            ' accumulated interest. Example: 5000 + 200 + 10 + 40 = 5250. On SQL Server the join
-            ' limits this pass to those accounts, so all other accounts keep the figure from the
-            ' first pass.
+            ' accumulated interest. Example: 5000 + 200 + 10 + 40 = 5250. The join, or on Oracle
+            ' the exists test, limits this pass to those accounts, so all other accounts keep the
+            ' figure from the first pass.
             ExecuteQuery(mSql, True, TransactionTimeOut)
             ' The previous date's snapshot tables are dropped. The current date's are dropped too,
             ' so a rerun on the same day can create them again without a name clash.
@@ -236,20 +241,20 @@ Public Class dNewDate
                 ExecuteQuery(mSql, True, TransactionTimeOut)
             ElseIf DBType = DataBaseTypeEnum.Oracle Then
                 mSql = " create table glpl" & CurDate & " As " & _
-                       " select *, " & TrnDate & " As currenttrndate " & _
-                       " from glpl "
+                       " select t.*, " & TrnDate & " As currenttrndate " & _
+                       " from glpl t "
                 ExecuteQuery(mSql, True, TransactionTimeOut)
                 mSql = " create table accounts" & CurDate & " As" & _
-                       " select *, " & TrnDate & " As currenttrndate " & _
-                       " from accounts "
+                       " select t.*, " & TrnDate & " As currenttrndate " & _
+                       " from accounts t "
                 ExecuteQuery(mSql, True, TransactionTimeOut)
                 mSql = " create table master" & CurDate & " As" & _
-                       " select *, " & TrnDate & " As currenttrndate " & _
-                       " from accountmaster "
+                       " select t.*, " & TrnDate & " As currenttrndate " & _
+                       " from accountmaster t "
                 ExecuteQuery(mSql, True, TransactionTimeOut)
                 mSql = " create table deposit" & CurDate & " As" & _
-                       " select *, " & TrnDate & " currenttrndate" & _
-                       " from depositmaster "
+                       " select t.*, " & TrnDate & " currenttrndate" & _
+                       " from depositmaster t "
                 ExecuteQuery(mSql, True, TransactionTimeOut)
                 ' Rows with acno 0 are kept in deposittrn.
                 mSql = " delete from deposittrn where acno <> 0 "
@@ -391,7 +396,7 @@ Public Class dNewDate
             Dim sqlstr As String
             If DBType = DataBaseTypeEnum.Oracle Then
                 sqlstr = " select dp.*  from depositmaster dp, accounttype at ,accounts a" & _
-                        " where dp.scheme = at.code and a.actype=at.code and a.currencycode=at.currencycode and dp.overduedate is null and maturitydate <= '" & _
+                        " where dp.acno=a.acno and dp.scheme = at.code and a.actype=at.code and a.currencycode=at.currencycode and dp.overduedate is null and maturitydate <= '" & _
                         GetDateStringForSQL(WorkingDate, False) & "' and maturitydate = provisiondate" & _
                         " and nvl(dp.status, 0) <> 9 " & _
                         " and (nvl(dp.MaturityCrAcNo, 0) <> 0 or (dp.acno in (select acno from interestpaymentdetail" & _
@@ -449,14 +454,14 @@ Public Class dNewDate
             Dim sqlstr As String
             If DBType = DataBaseTypeEnum.Oracle Then
                 sqlstr = " select " & dbHelper.GetFieldNames("depositmaster", "dp") & _
-                         ",nvl(at.OverdueGLAccount,0),nvl(at.OverdueIntGLAccount,0) as OverdueIntGLAccount,nvl(at.InterestPayableAccount,0) as InterestPayableAccount" & _
+                         ",nvl(at.OverdueGLAccount,0) as OverdueGLAccount,nvl(at.OverdueIntGLAccount,0) as OverdueIntGLAccount,nvl(at.InterestPayableAccount,0) as InterestPayableAccount" & _
                          ",nvl(at.GLAccountNumber,0) as GLAccountNumber,nvl(at.SchemeNature,'') as SchemeNature,nvl(Ledger,0) as Ledger from depositmaster" & _
                         " dp, accounttype at ,accounts a where dp.acno=a.acno and dp.scheme = at.code and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode)" & _
                         " and at.overduedays <> 0 and at.overdueglaccount <> 0" & _
                         " and dp.maturitydate <= '" & GetDateStringForSQL(WorkingDate, False) & _
                         "' and dp.maturitydate = dp.provisiondate and dp.overduedate is null" & _
                         " and NVL(dp.status,0) <> 9" & _
-                        " and at.OverdueDays <= (dp.MaturityDate-to_date('" & GetDateStringForSQL(WorkingDate, False) & "'))" & _
+                        " and at.OverdueDays <= (to_date('" & GetDateStringForSQL(WorkingDate, False) & "')-dp.MaturityDate)" & _
                         " order by dp.acno, dp.depositnumber "
             Else
                 ' The deposit must be at least OverdueDays past maturity: maturing on the 1st with
@@ -628,7 +633,7 @@ Public Class dNewDate
                 sqlstr = " select distinct am.acno  from accountmaster am ,accounts aa,accounttype at,accounttypebranchparameters ab" & _
                          " where am.acno = aa.acno(+) and nvl(aa.status, 0) <> 9 " & _
                          " and  aa.actype = at.code(+) " & _
-                         " and at.code = ab.code(+) and ab.todoption(+) = 1 " & _
+                         " and at.code = ab.code and aa.currencycode = ab.currencycode and aa.branchcode = ab.branchcode and ab.todoption = 1 " & _
                          " and nvl(aa.openingbalance, 0) < 0 and nvl(am.clearbalance, 0) > 1 " & _
                          " order by am.acno "
 
@@ -1380,15 +1385,15 @@ Public Class dNewDate
 
     ''' <summary>
     ''' Cumulative due principal through serial pInstNo. Instalment type 0 sums PrincipleBreakUp,
-    ''' and other types sum Amount. Example: breakups 100, 100, 120 with pInstNo 2 give 200. In the
-    ''' Amount form ISNULL wraps the sum, so an account with no schedule rows gives 0.
+    ''' and other types sum Amount. Example: breakups 100, 100, 120 with pInstNo 2 give 200. In
+    ''' both forms ISNULL wraps the sum, so an account with no schedule rows gives 0.
     ''' </summary>
     Public Function GetDuePrinciple(ByVal pAcno As Double, ByVal pInstNo As Short, ByVal bytInstalmentType As Byte) As Decimal
         Dim tmpTable As DataTable
         Dim tmpSql As String
         Try
             If bytInstalmentType = 0 Then
-                tmpSql = "select sum(" & GetIsNullForSQL() & "(PrincipleBreakUp,0)) as DuePrinciple" & _
+                tmpSql = "select " & GetIsNullForSQL() & "(sum(" & GetIsNullForSQL() & "(PrincipleBreakUp,0)),0) as DuePrinciple" & _
                          " from loanrepaymentsschedule where acno = " & pAcno & _
                          " and serialNo <= " & pInstNo
                 tmpTable = OpenDataTable(tmpSql, tmpTable, "", True)
@@ -1684,7 +1689,8 @@ Public Class dNewDate
             Throw LANVOVEXError(ex, "UpdateLoanInstallmenDueDate", gModuleName, True)
         Finally
             DropTempTableExist(mTemplon, False)
-            DropTempTableExist(mTemplon, True)
+            DropTempTableExist(mTemploanrepaymentsschedule, False)
+            cnClose()
         End Try
     End Function
 
@@ -1705,6 +1711,7 @@ Public Class dNewDate
                         " and isnull(dm.PaidInstallment, 0) <= dm.DueInstallament and dm.acno=a.acno and isnull(dm.status,0)<>9 and isnull(a.status,0)<>9 " & _
                         " and dm.MaturityDate >= '" & GetDateStringForSQL(mWorkingDate, False) & "' " & _
                         " and dm.Acno=s.loanacno and dm.depositnumber=1 and s.IsActive=1 and s.status<>9 ", True, TransactionTimeOut)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "CreateLoanPaymentFromSalaryDue", gModuleName, True)
         End Try
@@ -1728,6 +1735,7 @@ Public Class dNewDate
                          " and isnull(dm.PaidInstallment, 0) <= dm.DueInstallament and dm.acno=a.acno and isnull(dm.status,0)<>9 and isnull(a.status,0)<>9  and dm.MaturityDate >= '" & _
                          GetDateStringForSQL(mWorkingDate, False) & "' " & _
                          " and a.acno not in(select loanacno from LoanPaymentFromSalary where IsActive=1 and status<>9) and a.actype=at.code and a.currencycode=at.currencycode and at.schemenature='R' ", True, TransactionTimeOut)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "CreateLoanPaymentFromSalaryDueOtherThanCompany", gModuleName, True)
         End Try
@@ -1941,7 +1949,7 @@ Public Class dNewDate
 
                 ' Marking runs before unmarking, so a loan marked today whose Overdue5 is already
                 ' 0 is unmarked in the same run.
-                tmpSql = " Update LoanCollectionWithdrawalStop set UnMarkDate='" & GetDateStringForSQL(mWorkingDate, False) & "' where LoanAcNo in " & _
+                tmpSql = " Update LoanCollectionWithdrawalStop set UnMarkDate='" & GetDateStringForSQL(mWorkingDate, False) & "' where UnMarkDate is null and LoanAcNo in " & _
                          " (select acno from loandetails where isnull(Overdue5,0)=0) "
                 ExecuteQuery(tmpSql, True, TransactionTimeOut)
 
