@@ -115,7 +115,7 @@ Public Class dNpaCal
 						" (select acno,min(renewalDate) as limitrenDate, min(docrenewaldate) as docrendate," & _
 						"sum(drawingpower) as dpower ,min(stockrenewaldate) as stockrendate,sum(nvl(amount,0)) as LimitAmount from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 group by acno) " & _
 						" l on (am.acno =l.acno) ,accounts s,accounttype t ,Customer c " & _
-						" where s.customernumber=c.code and am.acno = s.acno and s.actype = t.code " & _
+						" where s.customernumber=c.code and am.acno = s.acno and s.actype = t.code and t.currencycode = s.currencycode " & _
 						" and (am.clearbalance < 0 or am.npacode >1) and s.basetype in(3, 4, 5) and " & GetIsNullForSQL() & "(s.status,0) <> 9 "
 			End If
 
@@ -187,7 +187,7 @@ Public Class dNpaCal
 						"sum(drawingpower) as dpower ,min(stockrenewaldate) as stockrendate,sum(nvl(amount,0)) as LimitAmount from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 group by acno) " & _
 						" l on (am.acno =l.acno) ,accounts s,accounttype t ,Customer c " & _
 						" where s.customernumber=c.code and am.acno = s.acno and s.actype = t.code " & _
-						" and (am.clearbalance < 0 or am.npacode >1) and s.basetype in(3,4, 5) and " & GetIsNullForSQL() & "(s.status,0) <> 9 "
+						" and (am.clearbalance < 0 or am.npacode >1 or (am.clearbalance >=0 and " & GetIsNullForSQL() & "(am.Interestind7,0) <> 0)) and s.basetype in(4, 5) and " & GetIsNullForSQL() & "(s.status,0) <> 9 "
 			End If
 
 			If AcType > 0 Then
@@ -225,7 +225,7 @@ Public Class dNpaCal
 			"am.clearbalance, npacode, npadate, InterestInd7,npainterest , s.openingbalance, s.openingdate,lastoperationdate, LimitRenDate ,DocRenDate , " & _
 			"ld.InstalmentAmount, ld.Principle, ld.DuePrinciple, ld.DueInterest, ld.DueCharges ,ld.RecPrinciple, ld.RecInterest, ld.RecCharges," & _
 			" ld.Overdue1, s.basetype, t.alphacode,t.accountname, ld.FirstInstDate, " & _
-			"ld.NextInstDate, ld.LastDisbDate NumberOfInst, ld.DueInstalment, ld.PaidInstalment," & _
+			"ld.NextInstDate, ld.LastDisbDate, ld.NumberOfInst, ld.DueInstalment, ld.PaidInstalment," & _
 			"ld.InstFrequency, ld.InstallmentType, ld.DueSilentInterest,ld.DueSilentPenal," & _
 			"ld.LoanMaturityDate, ld.DuePenal , ld.RecPenal, ld.DueSilentCharges, dpower " & _
 			" from accountmaster am LEFT OUTER JOIN loandetails ld ON ld.acno=am.acno ,accounttype t ,accounts s," & _
@@ -348,7 +348,7 @@ Public Class dNpaCal
 					 "from inpaprovisionmaster i,inpaparameter np, " & _
 					 "( select a.acno,c.npacode as custnpacode,am.npacode from accounts a,accountmaster am,customer c " & _
 					 "where a.acno=am.acno and a.customernumber=c.code and isnull(a.Status,0) <> 9 " & _
-					 " and  c.npacode>0 and ((c.npacode<>am.npacode and am.npacode>0)) )ab " & _
+					 " and  c.npacode>0 and ((c.npacode<>am.npacode and am.npacode>0))" & strCondBaseType & " )ab " & _
 					 "where i.acno=ab.acno and np.code=ab.custnpacode and i.npanature=1 and (IsNull(i.status,0)=1) " & _
 					 "and (i.isreversed=0 or i.isreversed is null)"
 
@@ -405,10 +405,10 @@ Public Class dNpaCal
 
 			If blnNPAProjected Then
 				strSQL = strSQL & " and c.npaprojectedcode>0 " & _
-								  " and isnull(a.status,0)<> 9 group by c.code,c.npaprojectedcode"
+								  " and isnull(a.status,0)<> 9 group by c.code,c.npacode,c.npaprojectedcode"
 			Else
 				strSQL = strSQL & " and c.npacode>0 " & _
-								  " and isnull(a.status,0)<> 9 group by c.code,c.npacode"
+								  " and isnull(a.status,0)<> 9 group by c.code,c.npacode,c.npaprojectedcode"
 			End If
 
 			' Count(c.Code) > 1 keeps only customers with more than one account that is not
