@@ -51,9 +51,9 @@ Public Class dOLTASPayNature
             Next
             Return UpdateDataTable(rs, True)
         Catch ex As Exception
-            ' Failures here return False instead of throwing, so callers see a save error only
-            ' through the return value.
-            InsertUpdateRecord = False
+            ' Failures here are rethrown, as in the other members, so callers see the cause of a
+            ' save error.
+            Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try
     End Function
     Public Function GetList(ByVal pOrder As Enums.EnumClass.myListOptions) As DataTable
