@@ -47,7 +47,7 @@ Public Class dOLTASTrn
 
                 End If
 
-                If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                If DBType = EnumClass.DataBaseTypeEnum.Oracle AndAlso pDR.RowState = DataRowState.Added Then
                     pDR.Item("Auto") = GetNextSequenceValue("SEQ_OLTASTRN")
                 End If
             Next
