@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports System.Data.OracleClient
+Imports System.Collections.Generic
 ''' <summary>
 ''' Data access for OffLineTransactions: offline teller entries keyed by branch, transaction date
 ''' and Auto, plus the pending balance per account.
@@ -31,13 +32,22 @@ Public Class dOffLineTransactions
             ' Add the missing primary key
             Dim BranchCode As Integer
             Dim trndate As Date
+            Dim nextAuto As New Dictionary(Of String, Integer)
             For Each row As DataRow In rs.Rows
                 If row.RowState = DataRowState.Added Then
                     BranchCode = row("BranchCode")
                     trndate = row("TrnDate")
                     ' Auto is numbered per branch and transaction date, so it is filled in before
                     ' UpdateDataTable to save the added row with its key.
-                    row("Auto") = GetNextOffLineAuto(BranchCode, trndate)
+                    Dim autoKey As String = BranchCode & "|" & GetDateStringForSQL(trndate, False)
+                    Dim newAuto As Integer
+                    If nextAuto.ContainsKey(autoKey) Then
+                        newAuto = nextAuto(autoKey) + 1
+                    Else
+                        newAuto = GetNextOffLineAuto(BranchCode, trndate)
+                    End If
+                    nextAuto(autoKey) = newAuto
+                    row("Auto") = newAuto
                 End If
             Next
             Return UpdateDataTable(rs, True)
