@@ -75,9 +75,9 @@ Public Class dOrganizationMaster
             pTable = OpenDataTable(sQuery)
             If pTable.Rows.Count <> 0 Then
                 If Type = EnumClass.Organization.Code Then
-                    Return pTable.Rows(0).Item("Descr").ToString()
-                ElseIf Type = EnumClass.Organization.Description Then
                     Return pTable.Rows(0).Item("Code").ToString()
+                ElseIf Type = EnumClass.Organization.Description Then
+                    Return pTable.Rows(0).Item("Descr").ToString()
                 Else
                     Return pTable.Rows(0).Item("Code").ToString() + "|" + pTable.Rows(0).Item("Descr").ToString
                 End If
