@@ -35,7 +35,9 @@ Public Class dPPFControl
         Try
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 For Each dr As DataRow In rs.Rows
-                    dr("Auto") = GetNextSequenceValue("seq_ppfcontrol")
+                    If dr.RowState = DataRowState.Added Then
+                        dr("Auto") = GetNextSequenceValue("seq_ppfcontrol")
+                    End If
                 Next
             End If
             InsertUpdateRecord = UpdateDataTable(rs, False)
