@@ -28,7 +28,7 @@ Partial Public Class dPRTProcess
                     "c.NoofShares as msharenos, " & _
                     "g.GuaranteeNo as mbgno, g.IssueDate as missdt, g.Amount as mbgAmt, g.Favouring as mFavour, g.Address as mfaAdd, g.Details as mbgDetail, g.GuaranteeType as  mbgTyp, " & _
                     "g.LimitNo as mbglmt, g.CommPattern as mcompat, g.Commission as mCommi, g.OtherCharges as mbgcharg, g.SigningAuthority as msingautho, " & _
-                    "g.VoucherType as mbgRefno, g.RefNo as mbgRefno, g.GrntPeriodMM as mbgperMM, g.GrntPeriodDD as mbgperDD, g.EffectiveDate as mbgEffdt, " & _
+                    "g.VoucherType as mbgVchTyp, g.RefNo as mbgRefno, g.GrntPeriodMM as mbgperMM, g.GrntPeriodDD as mbgperDD, g.EffectiveDate as mbgEffdt, " & _
                     "g.ExpiryDate as mExpdt, g.ClaimPeriodMM as mclmperMM, g.ClaimPeriodDD as mclmperDD, g.ClaimExpiryDate as mclmExpDt, g.Remarks as mBgRem, " & _
                     "g.SecurityRemarks as mgbSecRem, g.OtherBankName as mobnk, g.OtherBankAcNo as mobnkac, g.OtherBankGntNo as mobnkbgno, g.OtherBankIssueDate as mobgissdt, " & _
                     "g.OtherBankRemarks as mobnkRem, g.CancelDate as mcanceldt, g.CancelReason as mcancRes, g.CancelCharges as mCancCharg, g.RevokeDate as mbgRevok, " & _
