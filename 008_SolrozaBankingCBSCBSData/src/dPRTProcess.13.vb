@@ -90,9 +90,9 @@ Partial Public Class dPRTProcess
                         ' age in years. Eighteen years is about 6574.6 days.
                         ssql = ssql & " and ((to_date('" & GetDateStringForSQL(StDate, False) & "')-c.birthdate)/365.254) >= 18 and c.minor = 1 and s.basetype>1"
                     Else
-                        ' datediff(year) counts calendar-year boundaries crossed between the
-                        ' two dates, not completed years.
-                        ssql = ssql & " and datediff(year, c.birthdate,'" & GetDateStringForSQL(StDate, False) & "') >= 18 " & _
+                        ' The majority date is compared with StDate, so only completed years
+                        ' count.
+                        ssql = ssql & " and dateadd(year, 18, c.birthdate) <= '" & GetDateStringForSQL(StDate, False) & "' " & _
                                     " and c.minor = 1 and s.basetype>1"
                     End If
                 Case 2
@@ -147,6 +147,7 @@ Partial Public Class dPRTProcess
             ssql = ssql & " from accounts s ,customer c, qistransaction d " & _
                               " Where s.CustomerNumber = c.Code And s.AcNo = d.AcNo And s.BranchCode = d.BranchCode " & _
                               " and " & GetIsNullForSQL() & "(s.status,0) <> 9 and d.trndate is null " & _
+                              " and d.duedate between '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "' " & _
                               " and " & VB.IIf(UCase(CustInd) = "A", "s.acno", "c.code") & " Between " & StAcno & " and " & EndAcno
             If BrCode <> HOBRANCHCODE Then ssql = ssql & " and s.branchcode = " & BrCode
 
@@ -278,7 +279,8 @@ Partial Public Class dPRTProcess
              " and a.trndate = f.trndate" & _
              " and a.branchcode = f.branchcode " & _
              " and a.trndate >='" & GetDateStringForSQL(StDate, False) & "' and f.reasoncode in (" & EnumTransactionReasonCode.CBS_TRANS_REASON_CODE_INOP_AC_ACTIVET & "," & EnumTransactionReasonCode.CBS_TRANS_REASON_CODE_DORMANT_AC_ACTIVET & ") and " & _
-             GetIsNullForSQL() & "(b.status,0) <>9 "
+             GetIsNullForSQL() & "(b.status,0) <>9 " & _
+             " and " & VB.IIf(UCase(CustInd) = "A", "a.acno", "c.code") & " Between " & StAcno & " and " & EndAcno
             If BrCode <> HOBRANCHCODE Then ssql = ssql & " and b.branchcode = " & BrCode
             ' Ordering by account keeps all reactivations of one account together.
             ssql = ssql & " order by a.acno "
@@ -337,9 +339,9 @@ Partial Public Class dPRTProcess
                 ' is listed, 20 used gives 80 and 25 used gives 100, and neither is listed.
                 ssql = ssql & " and nvl(b.status,0) <> 9 and (Length(replace(a.PaidInd,'0','')) * 100) /Length(a.PaidInd)  > 80 and (Length(replace(a.PaidInd,'0','')) * 100) /Length(a.PaidInd) <100 "
             Else
-                ' Len returns an int here, so the division truncates. A ratio just above 80
-                ' becomes 80 and fails the first test, while Oracle keeps the fraction.
-                ssql = ssql & " and IsNull(b.status,0) <> 9 and  (Len(replace(a.PaidInd,'0','')) * 100) /Len(a.PaidInd)  > 80  and (Len(replace(a.PaidInd,'0','')) * 100) /Len(a.PaidInd) <100 "
+                ' Len returns an int here, so the product is taken as a decimal and the
+                ' division keeps the fraction, as on Oracle.
+                ssql = ssql & " and IsNull(b.status,0) <> 9 and  (Len(replace(a.PaidInd,'0','')) * 100.0) /Len(a.PaidInd)  > 80  and (Len(replace(a.PaidInd,'0','')) * 100.0) /Len(a.PaidInd) <100 "
             End If
             ' Both issue dates are inclusive.
             ssql = ssql & " and a.issueddate between '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "' " & _
