@@ -72,9 +72,10 @@ Partial Public Class dPRTProcess
         Dim MAWC_Temp As String = ""
         Try
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                MAWC_Temp = "FDBALCER"
-                ' Create Table As fails if the table already exists, so any earlier FDBALCER is
-                ' removed first.
+                ' Each call gets its own table name, so concurrent sessions never share one table.
+                MAWC_Temp = "FDBALCER" & Guid.NewGuid().ToString("N").Substring(0, 22).ToUpper()
+                ' Create Table As fails if the table already exists, so any earlier table of this
+                ' name is removed first.
                 DeleteDummyTable(MAWC_Temp)
                 ' The balance on StDate falls back in order: that day's closing balance, else the
                 ' earliest later closing balance, else the account's opening balance, else 0. For
