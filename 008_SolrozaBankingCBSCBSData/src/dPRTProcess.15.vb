@@ -223,7 +223,7 @@ Partial Public Class dPRTProcess
                 & "  t.Amount as CharegsAmount ,0 as CommChargedNo ,'Loan Type' as ChargesType ,  " _
                 & " cu.code,cu.ResAddress1,cu.ResAddress2,cu.ResAddress3,cu.ResCity   " _
                 & "  from " & CTrans & " t ,Accounts a ,Customer cu  " _
-                & " where t.acno = a.acno and a.status <> 9 " _
+                & " where t.acno = a.acno and " & GetIsNullForSQL() & "(a.status,0) <> 9 " _
                 & " and t.acno >= " & pAcno & " and t.acno <= " & pToAcno & "  " _
                 & " and " & GetIsNullForSQL() & "(t.status,0) =0 and t.Authorised = 1 and t.type < 26 " _
                 & "  and ((t.VoucherType= 38 ) or (a.basetype in (2,3,4) and t.type=15)) " _
