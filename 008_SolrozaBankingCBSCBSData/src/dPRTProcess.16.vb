@@ -163,10 +163,10 @@ Partial Public Class dPRTProcess
                          " CQM.SolveDate, CQM.Opr, CQM.SolveBy, CQM.OptionID, OPR.AlphaCode AS Operator, SPR.AlphaCode AS Supervisor, Cust.Name, Cust.ResPhone1, " & _
                          " Cust.ResAddress1, Cust.ResAddress2, Cust.ResAddress3, Cust.ResCity, Cust.ResPin,case CQM.audittype when 1 then 'SPL Audit' when 2 then 'RBI Audit' when 3 then 'Concurrent Audit' end AuditDescr  " & _
                          " FROM Customer Cust RIGHT OUTER JOIN " & _
-                         " ClientQueryMst CQM ON Cust.Code = CQM.CustomerNo and " & GetIsNullForSQL() & "(CQM.status,0)<>9 LEFT OUTER JOIN " & _
+                         " ClientQueryMst CQM ON Cust.Code = CQM.CustomerNo LEFT OUTER JOIN " & _
                          " Users SPR ON CQM.SolveBy = SPR.Code LEFT OUTER JOIN " & _
                          " Users OPR ON CQM.Opr = OPR.Code " & _
-                         " where CQM.CustomerNo Is Not null and CQM.QueryDate between '" & GetDateStringForSQL(FromDate, False) & _
+                         " where " & GetIsNullForSQL() & "(CQM.status,0)<>9 and CQM.CustomerNo Is Not null and CQM.QueryDate between '" & GetDateStringForSQL(FromDate, False) & _
                          "' and '" & GetDateStringForSQL(ToDate, False) & "' "
 
                 If fromCustNo > 0 AndAlso toCustNo > 0 Then
