@@ -208,7 +208,7 @@ Partial Public Class dPRTProcess
                     Select Case summary
                         Case 0
                             sqlstr.Append("select d.CrDr, a.acno,a.name,D.TrnDate,ResAddress1,ResAddress2,ResAddress3,ResCity,ResPin,D.Auto,D.Amount,D.Particulars,f.RemBranchCode,F.MTAcNo,f.BCRemarks RemBranchName,F.Favouring,F.ScheduleNumber ")
-                            sqlstr.Append(" from dailytransactions d,accounts a,customer c,trnremitdetails f ")
+                            sqlstr.Append(" from " & strSQL & " d,accounts a,customer c,trnremitdetails f ")
                             sqlstr.Append(" where d.acno = a.acno And a.customernumber = c.code and d.branchcode = f.branchcode and d.trndate = f.trndate  and d.auto = f.auto and d.acno = f.acno  ")
                             sqlstr.Append(" and D.VoucherType in (20) and d.trndate= '" & GetDateStringForSQL(pFromCloseDate, False) & "'")
                             sqlstr.Append(" AND d.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo)
@@ -218,7 +218,7 @@ Partial Public Class dPRTProcess
                             ' The totals must use the same joins and filters as the detail query
                             ' above, or the sums will not match the listed rows.
                             sqlstr.Append("select a.acno,a.name,sum(D.Amount) amount ")
-                            sqlstr.Append(" from dailytransactions d,accounts a,customer c,trnremitdetails f ")
+                            sqlstr.Append(" from " & strSQL & " d,accounts a,customer c,trnremitdetails f ")
                             sqlstr.Append(" where d.acno = a.acno And a.customernumber = c.code and d.branchcode = f.branchcode and d.trndate = f.trndate  and d.auto = f.auto and d.acno = f.acno  ")
                             sqlstr.Append(" and D.VoucherType in (20) and d.trndate= '" & GetDateStringForSQL(pFromCloseDate, False) & "'")
                             sqlstr.Append(" AND d.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo)
@@ -234,7 +234,7 @@ Partial Public Class dPRTProcess
                     ' and their address columns come back null.
                     sqlstr.Append(" select D.CrDr, D.acno,D.Trndate,Tr.RemConstituentBankCode,Tr.RemConstituentBranchCode,D.ChequeNumber,D.ChequeAlpha,D.Amount,A.Name,Tr.Favouring, ")
                     sqlstr.Append(" CB.Address1,CB.Address2,CB.Address3,CB.Pin,D.Particulars ")
-                    sqlstr.Append(" from DailyTransactions D,Accounts A ,TrnRemitDetails Tr left outer join constituentbank CB on Tr.RemConstituentBankCode = BankCode ")
+                    sqlstr.Append(" from " & strSQL & " D,Accounts A ,TrnRemitDetails Tr left outer join constituentbank CB on Tr.RemConstituentBankCode = BankCode ")
                     sqlstr.Append(" where D.AcNo = TR.AcNo And D.Auto = Tr.Auto ")
                     sqlstr.Append(" and D.acno = A.Acno and TR.SubtrCode='DD' ")
                     sqlstr.Append(" AND D.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo)
@@ -245,7 +245,7 @@ Partial Public Class dPRTProcess
                 ' columns.
                 Case 3
                     sqlstr.Append(" select d.CrDr, D.acno,D.Trndate,Tr.RemConstituentBankCode,Tr.RemConstituentBranchCode,D.ChequeNumber,D.Amount,A.Name,Tr.Favouring ")
-                    sqlstr.Append(" from DailyTransactions D,TrnRemitDetails Tr,Accounts A ")
+                    sqlstr.Append(" from " & strSQL & " D,TrnRemitDetails Tr,Accounts A ")
                     sqlstr.Append(" where D.AcNo = TR.AcNo And D.Auto = Tr.Auto ")
                     sqlstr.Append(" and D.acno = A.Acno and TR.SubtrCode='DD' ")
                     sqlstr.Append(" AND D.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo)
@@ -260,13 +260,13 @@ Partial Public Class dPRTProcess
                             ' trnremitdetails, so it can sum transactions that the detail query
                             ' omits.
                             sqlstr.Append("select d.CrDr, a.acno,a.name,d.TrnDate,ResAddress1,ResAddress2,ResAddress3,ResCity,ResPin,D.Auto,D.Amount,D.Particulars,F.Favouring,F.ScheduleNumber,f.BCRemarks RemBranchName ")
-                            sqlstr.Append(" from dailytransactions d,accounts a,customer c,trnremitdetails f  ")
+                            sqlstr.Append(" from " & strSQL & " d,accounts a,customer c,trnremitdetails f  ")
                             sqlstr.Append(" where d.acno = a.acno And a.customernumber = c.code and d.branchcode = f.branchcode and d.trndate = f.trndate  and d.auto = f.auto and d.acno = f.acno and D.VoucherType in (4) and d.trndate= '" & GetDateStringForSQL(pFromCloseDate, False) & "'")
                             sqlstr.Append(" AND d.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo & strCrdr)
                             sqlstr.Append(" Order by D.AcNo ")
                         Case 1
                             sqlstr.Append("select a.acno,a.name,sum(D.Amount) Amount ")
-                            sqlstr.Append(" from dailytransactions d,accounts a,customer c ")
+                            sqlstr.Append(" from " & strSQL & " d,accounts a,customer c ")
                             sqlstr.Append(" where d.acno = a.acno And a.customernumber = c.code and D.VoucherType in (4) and d.trndate= '" & GetDateStringForSQL(pFromCloseDate, False) & "'")
                             sqlstr.Append(" AND d.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo & strCrdr)
                             sqlstr.Append(" group by a.acno,a.name ")
