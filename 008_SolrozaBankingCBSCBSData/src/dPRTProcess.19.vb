@@ -47,7 +47,7 @@ Partial Public Class dPRTProcess
                          " left outer join " & mTableName & " d on b.glaccount = d.acno and vouchertype = 2  " &
                          " and ((cast(iccno as varchar2(20))= substr(ltrim(rtrim(substr(d.particulars, instr(d.particulars,':') + 1,  " &
                          " length(d.particulars)))),1,instr(ltrim(rtrim(substr(d.particulars, instr(d.particulars,':')+1,  " &
-                         " length(d.particulars)))),' ')) or cast(iccno as varchar(20))= ltrim(rtrim(substr(d.particulars, instr( " &
+                         " length(d.particulars)))),' ')-1) or cast(iccno as varchar(20))= ltrim(rtrim(substr(d.particulars, instr( " &
                          " d.particulars,':')+1, length(d.particulars)))))) and trndate = receivedate " &
                          "and d.status = 0  " &
                          " and authorised = 1 where a.iccnumber=b.iccno  " &
@@ -323,9 +323,9 @@ Partial Public Class dPRTProcess
                          " case "
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    SqlStr = SqlStr & "when  to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') - min(L.RenewalDate)  <= 0 then  " & _
+                    SqlStr = SqlStr & "when  min(L.RenewalDate) - to_date('" & GetDateStringForSQL(mWorkingDate, False) & "')  <= 0 then  " & _
                                       " sum(am.clearbalance) " & _
-                                      " when  to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') - min(L.RenewalDate)  > 0 then  "
+                                      " when  min(L.RenewalDate) - to_date('" & GetDateStringForSQL(mWorkingDate, False) & "')  > 0 then  "
                 Else
                     SqlStr = SqlStr & "when  DATEDIFF(DAY,'" & GetDateStringForSQL(mWorkingDate, False) & "',min(L.RenewalDate))  <= 0 then  " & _
                                       " sum(am.clearbalance) " & _
