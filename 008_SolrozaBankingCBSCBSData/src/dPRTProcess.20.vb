@@ -68,7 +68,8 @@ Partial Public Class dPRTProcess
                 End If
                 lCmdStr = lCmdStr & " and ibcDate >=  '" & GetDateStringForSQL(FromDate, False) & "'" & " and ibcDate <=  '" & GetDateStringForSQL(ToDate, False) & "' and a.ibcnumber >= " & FromIbcNo & "  and a.ibcnumber <= " & ToIbcNo & " "
                 If Not AcceptorNameFrom.Trim = "" Or Not AcceptorNameTo.Trim = "" Then
-                    lCmdStr = lCmdStr & " and a.AcceptorName Between '" & AcceptorNameFrom.Replace("'", "''") & "' and '" & AcceptorNameTo.Replace("'", "''") & "'"
+                    If Not AcceptorNameFrom.Trim = "" Then lCmdStr = lCmdStr & " and a.AcceptorName >= '" & AcceptorNameFrom.Replace("'", "''") & "'"
+                    If Not AcceptorNameTo.Trim = "" Then lCmdStr = lCmdStr & " and a.AcceptorName <= '" & AcceptorNameTo.Replace("'", "''") & "'"
                 End If
                 lCmdStr = lCmdStr & " order by a.ibcnumber "
             Else
@@ -110,7 +111,8 @@ Partial Public Class dPRTProcess
 
                 
                 If Not AcceptorNameFrom.Trim = "" Or Not AcceptorNameTo.Trim = "" Then
-                    lCmdStr = lCmdStr & " and a.AcceptorName Between '" & AcceptorNameFrom.Replace("'", "''") & "' and '" & AcceptorNameTo.Replace("'", "''") & "'"
+                    If Not AcceptorNameFrom.Trim = "" Then lCmdStr = lCmdStr & " and a.AcceptorName >= '" & AcceptorNameFrom.Replace("'", "''") & "'"
+                    If Not AcceptorNameTo.Trim = "" Then lCmdStr = lCmdStr & " and a.AcceptorName <= '" & AcceptorNameTo.Replace("'", "''") & "'"
                 End If
                 lCmdStr = lCmdStr & " order by a.ibcnumber "
             End If
