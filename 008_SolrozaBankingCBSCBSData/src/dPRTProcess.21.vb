@@ -69,6 +69,7 @@ Partial Public Class dPRTProcess : Inherits clsCommon
                     mBatchNumber = Left(mBatchNumber, Len(mBatchNumber) - 1)
                 End If
             End If
+            If mBatchNumber = "" Then mBatchNumber = "NULL"
 
             ' The first half takes lines whose CurrencyRate is 1. The second half takes every
             ' other rate, with null counting as 0, so the two halves never share a line.
