@@ -58,16 +58,16 @@ Partial Public Class dPRTProcess
                 ' This is the Oracle form of the same fallback. rownum < 2 over the ordered inner
                 ' query takes the earliest later row, as Top 1 does in the other branch.
                 GenSql = "select c.title,c.code as custno,c.resaddress1,c.resaddress2,c.resaddress3,c.rescity,c.respin,c.resphone1,c.resphone2," &
-                           " at.alphacode,a.acno,a.name,a.openingdate,ln.principle,l1.trndate,l1.intamount,l1.prinamount, a.CurrencyCode, " _
+                           " at.alphacode,a.acno,a.name,a.openingdate,ln.principle,l1.trndate,l1.intamount,0 as prinamount, a.CurrencyCode, " _
                            & " NVL((select ClosingBalance from Balances where trndate = '" & CDate(pEnDate).ToString(SQLDATEFORMAT(False)) & "' and a.acno = acno) ," _
                            & " NVL((select * from (select OpeningBalance from Balances  " _
                            & "  where trnDate > '" & CDate(pEnDate).ToString(SQLDATEFORMAT(False)) & "' " _
                            & "  and a.acno = acno  order by TrnDate) where rownum < 2),a.OpeningBalance))" _
                            & " as ClearBalance  " _
                            & " from accounts a,accounttype at,loandetails ln,customer c,AccountMaster am, " &
-                           " (select m.acno,m.trndate," & GetIsNullForSQL() & "(sum(m.amount),0) as intamount from " & trnTableName & " m,loandetails l,trnloandetails t    " &
+                           " (select m.acno,m.trndate," & GetIsNullForSQL() & "(sum(m.amount),0) as intamount from " & trnTableName & " m,loandetails l    " &
                            " where l.acno between " & pStAcNo & " and " & pEnAcno &
-                           " and t.acno=l.acno and t.branchcode=m.branchcode and t.trndate=m.trndate and t.dailyauto=m.auto and m.acno=l.acno and m.crdr<4 and " & GetIsNullForSQL() &
+                           " and m.acno=l.acno and m.type=21 and m.crdr>3 and " & GetIsNullForSQL() &
                            "(m.status,0)=0 and m.authorised=1 and m.trndate between '" & CDate(pStDate).ToString(SQLDATEFORMAT(False)) & "' and '" & CDate(pEnDate).ToString(SQLDATEFORMAT(False)) & "' group by m.acno,m.trndate) l1 where a.acno = ln.acno and a.acno = l1.acno and a.actype=at.code " &
                              " and UPPER(a.currencycode) = UPPER(at.currencycode) " &
                              " and a.acno = am.acno and l1.acno = am.acno " &
@@ -230,7 +230,7 @@ Partial Public Class dPRTProcess
         Dim dtKYC As DataTable
         Dim KYCCondition As New StringBuilder
         Try
-            dt = OpenDataTable("select c.TableCode,C.FieldCode,t.TableName,t.FieldName,isnull(c.FieldDescr,t.FieldDescription) as FieldDescription" _
+            dt = OpenDataTable("select c.TableCode,C.FieldCode,t.TableName,t.FieldName," & GetIsNullForSQL() & "(c.FieldDescr,t.FieldDescription) as FieldDescription" _
                                & " from CustomerKYCPara c, " _
                               & " TableAndFieldNames  t where c.TableCode=t.TableNumber and c.FieldCode=t.FieldNumber" _
                               & " and c.Mandatary=1 and c.CustBaseType=" & pCustBaseType _
