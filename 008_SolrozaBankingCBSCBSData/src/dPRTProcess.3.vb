@@ -78,11 +78,11 @@ Partial Public Class dPRTProcess
             ' balance.
             If BalDate <> WorkingDate Then
                 If DBType = DataBaseTypeEnum.SQLSERVER Then
-                    ' If no later balances row exists, ISNULL falls back to a.Openingbalance.
+                    ' If no later balances row exists, ISNULL falls back to am.clearbalance.
                     SQL = "select a.customernumber,a.name,'" & WorkingDate & "' as Baldate, " & _
                     "c.resaddress1, c.resaddress2, c.resaddress3, C.rescity, c.resPin,c.office,c.resphone1,c.cellphone, " & _
                     "c.officeaddress1, c.officeaddress2, c.officeaddress3, c.offcity , c.offpin, t.alphacode,a.acno,a.branchcode, a.CurrencyCode, " & _
-                    "isnull((select top 1 openingbalance from balances where acno=am.acno and trndate >'" & GetDateStringForSQL(WorkingDate, False) & "' order by trndate),a.Openingbalance) as clearbalance "
+                    "isnull((select top 1 openingbalance from balances where acno=am.acno and trndate >'" & GetDateStringForSQL(WorkingDate, False) & "' order by trndate),am.clearbalance) as clearbalance "
 
                     ' OBalDate is always produced, blank when not requested, so the column set
                     ' stays the same. The subquery must find at most one RegionDateMst row per
@@ -143,6 +143,7 @@ Partial Public Class dPRTProcess
                     SQL = SQL & " from accountmaster am, accounts a, customer c,accounttype t" & _
                     " Where am.AcNo = a.AcNo  and UPPER(t.currencycode) = UPPER(a.currencycode) And a.CustomerNumber = c.Code " & _
                     IIf(CloseAc, "and NVL(a.status,0) <> 9  ", "") & IIf(Not mShowZeroBalanceRecords, " and nvl((select * from (select  openingbalance from balances where acno=am.acno and trndate >'" & GetDateStringForSQL(BalDate, False) & "' order by trndate) where rownum < 2),am.clearbalance) > 0 ", "") & " and a.actype = t.code and  " & IIf(CustInd = "A", " am.acno ", " c.code ") & "between " & StAcno & " and " & EndAcno
+                    If BrCode <> HOBRANCHCODE Then SQL = SQL & " and a.branchcode = " & BrCode
 
                     If bankNature = BankNatureEnum.SBI Or baseType = 6 Then
                         SQL = SQL & " union all select a.customernumber,a.name,'" & WorkingDate & "' as Baldate, " & _
@@ -194,9 +195,9 @@ Partial Public Class dPRTProcess
                         SQL = SQL & " , '' as OBalDate "
                     End If
 
-                    ' Deposits are summed without a date cutoff here. Rows with a NULL status fail
-                    ' status <> 9 and are left out of the sum.
-                    SQL = SQL & " from (select Acno,sum(DepositAmount) as ClearBalance from Depositmaster where status <> 9 Group by AcNo)  am, accounts a, customer c,accounttype t " & _
+                    ' Deposits are summed without a date cutoff here. Rows with a NULL status
+                    ' count as open and are included in the sum.
+                    SQL = SQL & " from (select Acno,sum(DepositAmount) as ClearBalance from Depositmaster where " & GetIsNullForSQL() & "(status,0) <> 9 Group by AcNo)  am, accounts a, customer c,accounttype t " & _
                     "Where am.acno = a.acno  and UPPER(t.currencycode) = UPPER(a.currencycode) And a.customernumber = c.code " & _
                     IIf(CloseAc, " and " & GetIsNullForSQL() & "(a.status,0) <> 9  ", "") & IIf(Not mShowZeroBalanceRecords, " and am.clearbalance > 0 ", "") & "and a.actype = t.code and " & IIf(CustInd = "A", " am.acno ", " c.code ") & "between " & StAcno & " and " & EndAcno
                     If BrCode <> HOBRANCHCODE Then SQL = SQL & " and a.branchcode = " & BrCode
@@ -226,7 +227,7 @@ Partial Public Class dPRTProcess
             SQL = "select d.acno,depositnumber ,receiptnumber,c.name,depositdate,totalrenewal, " & _
                         "c.resaddress1, c.resaddress2, c.resaddress3, C.rescity, c.resPin,c.office," & _
                         "a.CurrencyCode, c.OfficeAddress1 , c.OfficeAddress2, c.OfficeAddress3, c.OffCity, " & _
-                        "c.OffPin Scheme ,d.BranchCode,DepositAmount, DepositDate, PeriodMonth,PeriodDays," & _
+                        "c.OffPin, Scheme ,d.BranchCode,DepositAmount, DepositDate, PeriodMonth,PeriodDays," & _
                         "interestrate,renewaldate, MaturityDate , MaturityAmount, overduedate, DateOfDeposit, NoOfRenewal," & _
                         " t.AlphaCode, t.AccountName from depositmaster d,accounts a, customer c ,accounttype t " & _
                         "Where d.Acno = a.Acno  and UPPER(t.currencycode) = UPPER(a.currencycode) And a.CustomerNumber = c.Code And a.AcType = t.Code  and d.acno between " & StAcno & " and " & EndAcno
