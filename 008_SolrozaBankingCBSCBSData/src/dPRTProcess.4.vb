@@ -217,7 +217,7 @@ Partial Public Class dPRTProcess
                     " t.AccountName, CLearBalance, PendingClg, l.*, a.CurrencyCode, a.CurrencyCode, " & _
                     " case when abs(clearbalance)> l.drawingpower then abs(clearbalance)" & _
                     " - abs(l.drawingpower) else 0 end as dpexcess, " & _
-                    " sure.name as sname ,sure.custno as sno, sure.resaddress1 as sadd1," & "sure.resaddress2 as sadd2,sure.resaddress2 as sadd2,sure.rescity as scity, " & _
+                    " sure.name as sname ,sure.custno as sno, sure.resaddress1 as sadd1," & "sure.resaddress2 as sadd2,sure.resaddress3 as sadd3,sure.rescity as scity, " & _
                     " (select descr from securitynature where code = l.limitnature  and langid = " & strLang.ToUpper & ") as SECNATURE , " & _
                     " (select descr from classification where code = c.classification  and langid = " & strLang.ToUpper & ") as Classification " & _
                     " from accountmaster am,accounts a, customer c ,accounttype t, limitaccount l," & _
@@ -314,7 +314,7 @@ Partial Public Class dPRTProcess
                 " VoucherTakenFrom , VoucherType, ScrollID, TokenID, m.AdviceFlag, EntryNode " & _
                 " from accounts a, customer c ,accounttype t,dailytransactions  m,TransactionType tt " & _
                 " Where m.Acno = a.Acno And a.CustomerNumber = c.Code And a.AcType = t.Code " & _
-                " and m.type =tt.code and m.type < 26 and m.authorised=1 and " & GetIsNullForSQL() & "(m.status,0) =0 " & _
+                " and UPPER(a.currencycode) = UPPER(t.currencycode) and m.type =tt.code and m.type < 26 and m.authorised=1 and " & GetIsNullForSQL() & "(m.status,0) =0 " & _
                 " and m.trndate between '" & GetDateStringForSQL(CDate(StDate), False) & "' and '" & GetDateStringForSQL(CDate(EndDate), False) & "' and a." & _
                 "acno between " & StAcno & " and " & EndAcno
 
