@@ -262,13 +262,14 @@ Partial Public Class dPRTProcess
 
                 SqlST = SqlST & "  m.auto in ( " & pList & ") and "
 
-                ' In update mode the select built so far, including joins and the voucher type
-                ' filter, is thrown away and replaced by an UPDATE on sTable alone. Conditions
+                ' In update mode the select built so far, including joins, is thrown away and
+                ' replaced by an UPDATE on sTable alone, with the voucher type filter re-added. Conditions
                 ' added after this point that use a., t. or other aliases must stay off when
                 ' UpdateFlg is set, as the a.status and BaseType filters below already do.
                 If UpdateFlg Then
                     SqlST = " Update " & sTable & "  set m.PrintVoucher = 1 where  m.authorised=1 and " & _
                             " auto in ( " & pList & ") and "
+                    If pPO_DD_All = 1 Or pPO_DD_All = 2 Then SqlST = SqlST & " m.vouchertype = " & IIf(pPO_DD_All = 1, 3, 2) & " and "
                 End If
 
             Else
@@ -278,6 +279,7 @@ Partial Public Class dPRTProcess
                     SqlST = " Update " & sTable & "  set m.PrintVoucher = 1 where " & _
                             " m.authorised=1 and auto between " & sRecno & " and " & _
                         Erecno & "  and "
+                    If pPO_DD_All = 1 Or pPO_DD_All = 2 Then SqlST = SqlST & " m.vouchertype = " & IIf(pPO_DD_All = 1, 3, 2) & " and "
                 End If
 
             End If
