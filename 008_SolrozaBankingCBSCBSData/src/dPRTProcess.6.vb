@@ -97,11 +97,19 @@ Partial Public Class dPRTProcess
 
      If Not StAcno = 0 Then
        If pInterBr = 0 And ATMVoucher <> 1 Then
-         query = query & " and m.acno between " & StAcno & " and " & EndAcno
+         If EndAcno = 0 Then
+           query = query & " and m.acno >= " & StAcno
+         Else
+           query = query & " and m.acno between " & StAcno & " and " & EndAcno
+         End If
        Else
          ' Here the bounds are characters 5 to 7 of the account number, compared with AcType. For
          ' example, 1234567890 gives 567.
-         query = query & " and m.AcType between " & Mid(CStr(StAcno), 5, 3) & " and " & Mid(CStr(EndAcno), 5, 3)
+         If EndAcno = 0 Then
+           query = query & " and m.AcType >= " & Mid(CStr(StAcno), 5, 3)
+         Else
+           query = query & " and m.AcType between " & Mid(CStr(StAcno), 5, 3) & " and " & Mid(CStr(EndAcno), 5, 3)
+         End If
        End If
      End If
      ' A null EntryNode counts as 0, so such rows pass only when sTNo is 0.
@@ -133,6 +141,7 @@ Partial Public Class dPRTProcess
          query = query & " and m.SystemGenerated = 1 "
        End If
      End If
+     Dim updateQuery As String = query
      Dim selectStmt As String = ""
      ' Oracle uses rownum < 2 where the other branch uses TOP 1. Both take a single row per
      ' lookup. Without a dividend row, accounts whose type has SocOrMemType show the GL account
@@ -257,7 +266,7 @@ Partial Public Class dPRTProcess
        ' Ordering by batch then scroll keeps each batch's rows together.
        getSIVoucherPrint = OpenDataTable(query & " order by m.tdbatchnumber,m.scrollid", "", True)
      Else
-       query = Replace(query, "m.", " ")
+       query = Replace(updateQuery, "m.", " ")
        query = Replace(query, "M.", " ")
        ExecuteQuery(query, True, 180)
      End If
