@@ -283,12 +283,12 @@ Partial Public Class dPRTProcess
                                 " InterestPaid,MaturityAmount,MaturityDate,InstallmentFrequency, InstallmentAmount," & _
                                 "DueInstallament,PaidInstallment,RenewalDate, s.CurrencyCode, NoOfRenewal,TotalRenewal,s.name," & _
                                 " d.* ,t.name as tname from depositmaster dm,transactiontype t,accounts s,dailytransactions d" & _
-                                " Where d.Acno = s.Acno And d.Acno = dm.Acno And t.Code = d.Type and d.printimmediate =1" & _
+                                " Where d.Acno = s.Acno And d.Acno = dm.Acno And d.DepositNumber = dm.DepositNumber And t.Code = d.Type and d.printimmediate =1" & _
                                 " and d.acno  =" & StAcno & " and d.depositnumber = " & DepNo
-            ' Without IsNull, a row whose PrintVoucher is null fails the <> 1 test and is also
-            ' left out when RePrint is false.
+            ' A null PrintVoucher counts as 0, so an unprinted row is kept when RePrint is
+            ' false.
             If Not RePrint Then
-                SqlStr = SqlStr & " and d.PrintVoucher <> 1 "
+                SqlStr = SqlStr & " and " + GetIsNullForSQL() + "(d.PrintVoucher,0) <> 1 "
             End If
             Tmpdt = OpenDataTable(SqlStr, TableName, True)
             Return Tmpdt
