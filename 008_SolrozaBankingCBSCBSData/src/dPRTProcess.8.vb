@@ -295,8 +295,8 @@ Partial Public Class dPRTProcess
             ' 1000 the account is listed. Both values default to 0 when null.
             strsql = strsql & " from accountmaster am, accounts s ,customer c ,accounttype t, " & _
             " (Select AcNo, Min(ClosingBalance) As MinBal from Balances " & _
-            "Where AcNo Between " & StAcno & " and " & EndAcno & " " & _
-            "And TrnDate Between '" & GetDateStringForSQL(sDate, False) & "' " & _
+            "Where " & IIf(VB.UCase(CustInd) = "A", "AcNo Between " & StAcno & " and " & EndAcno & " And ", "") & _
+            "TrnDate Between '" & GetDateStringForSQL(sDate, False) & "' " & _
             "And '" & GetDateStringForSQL(eDate, False) & "'  Group By AcNo ) N " & _
             " Where am.Acno = s.Acno " & _
                 "And s.CustomerNumber = c.Code and s.actype = t.code  and UPPER(s.currencycode) = UPPER(t.currencycode) " & _
