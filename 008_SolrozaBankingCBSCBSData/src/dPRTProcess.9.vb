@@ -295,6 +295,9 @@ Partial Public Class dPRTProcess
                "and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(s.status,0) <> 9 " & _
                " and " & IIf(UCase(CustInd) = "A", "am.acno", "c.code") & " Between " & StAcno & " and " & EndAcno & _
                " and SanctionDate between '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "'"
+            If EndAmt > 0 Then
+                pStr = pStr & " and l.Amount between " & StAmt & " and " & EndAmt
+            End If
 
             '
             If BrCode <> HOBRANCHCODE Then
