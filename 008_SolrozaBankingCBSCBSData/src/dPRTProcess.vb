@@ -59,7 +59,7 @@ Partial Public Class dPRTProcess
                    & "CASE WHEN b.TYPE=1 THEN b.AMOUNT ELSE 0 END as CASH," _
                    & "CASE WHEN b.TYPE=2 THEN b.AMOUNT ELSE 0 END as  CLR," _
                    & "CASE WHEN b.TYPE=3 THEN b.AMOUNT ELSE 0 END as TRF from trnutility a," & strtblname & " b,utilservicetype c,utilityMaster d Where a.Auto = b.Auto and a.branchcode=b.branchcode and a.trndate=b.trndate And A.Valid=1 And c.Code = d.ServiceType and " & GetIsNullForSQL() & "(b.status,0)=0 and b.authorised=1 and b.type<26 and " _
-                   & "b.trndate='" & GetDateStringForSQL(CDate(VDate), False) & "' and c.code=" & vSType & " and b.branchcode=" & vBranchID & " and UPPER(b.langid) = " & strLang.ToUpper() & " order by b.acno"
+                   & "b.trndate='" & GetDateStringForSQL(CDate(VDate), False) & "' and c.code=" & vSType & " and b.branchcode=" & vBranchID & " and UPPER(c.langid) = " & strLang.ToUpper() & " order by b.acno"
             End If
 
             Return OpenDataTable(StrSql, TableName, True)
