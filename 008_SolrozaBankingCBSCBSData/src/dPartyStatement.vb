@@ -585,8 +585,8 @@ lblcontinue1:
                 ' Books with Indicator 9, or not authorised, are left out.
                 pStr = "  select  ChequeNumber as StartNo,(ChequeNumber + Pages - 1) as EndNo  " & _
                               "from ChequeBook    where Acno = " & pAcNo & _
-                              " and Isnull(Indicator,0) <> 9  " & _
-                              " and Isnull(authorised,0) = 1 " & _
+                              " and " & GetIsNullForSQL() & "(Indicator,0) <> 9  " & _
+                              " and " & GetIsNullForSQL() & "(authorised,0) = 1 " & _
                               " and BranchCode = " & pBrcode & " " & _
                               " and IssuedDate between  '" & GetDateStringForSQL(CDate(pFDate), False) & "'  and '" & GetDateStringForSQL(CDate(pTDate), False) & "'  order by ChequeNumber "
             ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -1019,7 +1019,7 @@ lblcontinue1:
                     Me.ExecuteQuery(strSqlUL, True, 180)
                 End If
                 ' The FromDate literal is prepended to every column of the work table.
-                strSqlUL = "select '" & pFromDate.ToString("yyyy-MM-dd") & "' as  FromDate,* from " & strPartyStmtTblName & " order by acno,tdate,recno"
+                strSqlUL = "select '" & pFromDate.ToString("yyyy-MM-dd") & "' as  FromDate,t.* from " & strPartyStmtTblName & " t order by acno,tdate,recno"
             End If
             rsData = Me.OpenDataTable(strSqlUL, "", True)
             Return rsData
@@ -1450,7 +1450,7 @@ lblcontinue1:
             Else
                 strPartyStmtTblName = "PartyStmtTempDAB1" + CStr(pTerminalId) + CStr(pUserId)
             End If
-            ' No Finally block drops this table on exit. This drop also clears a table left by the
+            ' On Oracle the Finally block drops this table on exit. This drop also clears a table left by the
             ' previous call under the same name.
             DropTableExist(strPartyStmtTblName, True)
             If pOnlyNillTrnAc Then
@@ -1467,8 +1467,8 @@ lblcontinue1:
                     strSqlUL = " create table " & strPartyStmtTblName & " AS " & _
                                 " select a.acno,'" & GetDateStringForSQL(pToDate, False) & "' as tdate,' ' as trntype,'No Transactions' as particulars, 0 as chequenumber," & _
                                 "0 as depositnumber,0 as crdr,0 as amount,0 as recno,0 as branchcode, a.customernumber as custno,a.name, " & _
-                                "nvl((select openingbalance from (select  nvl(openingbalance,0) from balances where trndate>'" & GetDateStringForSQL(pToDate, False) & "' and acno=a.acno order by trndate) where rownum <2),a.openingbalance) as opbal, " & _
-                                "clbal=nvl(a.openingbalance,0),0 as credit,0 as debit, balance=nvl(a.openingbalance,0),a.basetype as basetype, a.currencycode,at.alphacode ,at.AccountName ,at.code as atype,'' as ValueDate  " & _
+                                "nvl((select openingbalance from (select  nvl(openingbalance,0) as openingbalance from balances where trndate>'" & GetDateStringForSQL(pToDate, False) & "' and acno=a.acno order by trndate) where rownum <2),a.openingbalance) as opbal, " & _
+                                "nvl(a.openingbalance,0) as clbal,0 as credit,0 as debit, nvl(a.openingbalance,0) as balance,a.basetype as basetype, a.currencycode,at.alphacode ,at.AccountName ,at.code as atype,'' as ValueDate  " & _
                                 "from accounts a,accounttype at   where a.actype=at.code and Upper(a.currencycode)=Upper(at.currencycode) and  " & _
                                  " a.acno not in (select distinct acno from balances where acno between " & pFromAc & " and " & pToAc & " and trndate between '" & GetDateStringForSQL(pFromDate, False) & "' and '" & GetDateStringForSQL(pToDate, False) & "') and a.acno between " & pFromAc & " and " & pToAc & " "
                 End If
@@ -1511,7 +1511,7 @@ lblcontinue1:
                               " d.auto as recno,d.branchcode,a.name,a.customernumber as custno," & _
                               " a.openingbalance as opbal, " & _
                               " nvl((select nvl(clearbalance,0) from accountmaster where acno=a.acno)," & _
-                              " (select nvl(clearbalance,0) from glpl where acno=a.acno)) as clbal,case when crdr<4 as then amount else 0 end credit, " & _
+                              " (select nvl(clearbalance,0) from glpl where acno=a.acno)) as clbal,case when crdr<4 then amount else 0 end as credit, " & _
                               " case when crdr>3 then amount else 0 end as debit, Nvl(a.openingbalance,0) balance, " & _
                               " a.basetype as basetype," & _
                               " a.currencycode,at.alphacode,at.AccountName ,a.EefcaPer,at.code as atype,d.ValueDate, " & _
@@ -1544,7 +1544,7 @@ lblContinue:
                     If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,trntype=isnull((select name from transactiontype  where code=m.type),''),m.particulars, Isnull(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  m.closingbalance as clbal,credit=case when crdr<4 then amount else 0 end,debit=case   when crdr>3 then amount else 0 end,balance=isnull(a.openingbalance,0),a.basetype as basetype, a.currencycode,at.alphacode,at.AccountName,a.EefcaPer ,at.code as atype,m.ValueDate,br.alphacode as bralpha ,m.TdBatchNumber,m.ScrollId "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,nvl((select name from transactiontype  where code=m.type),'') as trntype,m.particulars, nvl(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  m.closingbalance as clbal,case when crdr<4 then amount else 0 end as credit, case when crdr>3 then amount else 0 end as debit, balance=nvl(a.openingbalance,0),a.basetype as basetype, a.currencycode,at.alphacode,at.AccountName,a.EefcaPer ,at.code as atype,m.ValueDate,br.alphacode as bralpha ,m.TdBatchNumber,m.ScrollId "
+                        strSqlUnion = strSqlUnion & " select m.acno as acno,m.trndate as tdate,nvl((select name from transactiontype  where code=m.type),'') as trntype,m.particulars, nvl(t.ChequeNo,m.chequenumber) as chequenumber,m.depositnumber,m.crdr,m.amount,  m.auto as recno,m.branchcode,a.name,a.customernumber as custno, m.openingbalance as opbal,  m.closingbalance as clbal,case when crdr<4 then amount else 0 end as credit, case when crdr>3 then amount else 0 end as debit, nvl(a.openingbalance,0) as balance,a.basetype as basetype, a.currencycode,at.alphacode,at.AccountName,a.EefcaPer ,at.code as atype,m.ValueDate,br.alphacode as bralpha ,m.TdBatchNumber,m.ScrollId "
                     End If
                     If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         If pFromDate = pWorkingDate Or pToDate = pWorkingDate Then
@@ -1605,7 +1605,11 @@ lblcontinue1:
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetStatementListDab", g_modName, True)
         Finally
-
+            If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
+                Me.cnClose()
+            Else
+                If strPartyStmtTblName.Trim <> "" Then DropTableExist(strPartyStmtTblName, True)
+            End If
         End Try
     End Function
     ''' <summary>
@@ -1823,12 +1827,14 @@ lblcontinue1:
             Else
                 Me.ExecuteQuery(pStrData, True, 180)
             End If
-            ' Only pRepOrder 1 or 2 replaces pStrData with a read query: 1 orders by account, 2 by
-            ' date.
+            ' pStrData is replaced with a read query: pRepOrder 1 orders by account, 2 by
+            ' date, and any other value reads the rows unordered.
             If pRepOrder = 1 Then
                 pStrData = " select * from " & pTabl & " order by acno,trndate,recno"
             ElseIf pRepOrder = 2 Then
                 pStrData = " select * from " & pTabl & " order by trndate,recno,acno"
+            Else
+                pStrData = " select * from " & pTabl
             End If
             rsData = Me.OpenDataTable(pStrData, "", True)
             If objRptDoc.GetReport(EnumClass.ReportId.GLPLTransReport, EnumClass.RptFileTypeEnum.CrystalReport, True) Then
