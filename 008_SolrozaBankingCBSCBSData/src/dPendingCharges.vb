@@ -71,7 +71,7 @@ Public Class dPendingCharges
             ' SUM over no rows gives null, which becomes 0.
             Return CDec(IIf(IsDBNull(rs.Rows(0).Item(0)), 0, rs.Rows(0).Item(0)))
         Catch ex As Exception
-            Return 0D
+            Throw LANVOVEXError(ex, "GetPendingChargesAsOnForAcNo", gModuleName)
         End Try
     End Function
     Public Function GetListOfPendingChgForAcNo(ByVal pAsOn As Object, ByVal pAcno As Double) As DataTable
@@ -97,7 +97,7 @@ Public Class dPendingCharges
             If rs.Rows.Count <= 0 Then Return Nothing
             Return rs
         Catch ex As Exception
-            Return Nothing
+            Throw LANVOVEXError(ex, "GetListOfPendingChgForDate", gModuleName)
         End Try
     End Function
 
@@ -106,7 +106,7 @@ Public Class dPendingCharges
         Dim RetVal As Double
         Dim sSQL As String
         Try
-            ' Sums Pendingamount, not amount, with no date limit. Unlike the methods above, errors
+            ' Sums Pendingamount, not amount, with no date limit. Unlike some of the methods above, errors
             ' are thrown here.
             sSQL = " Select " & GetIsNullForSQL() & "(sum(Pendingamount),0) from PendingCharges where AcNo  = " & pAcNo & " and (iscollected is null or iscollected = 0) "
             RetVal = CDbl(ExecuteScalar(sSQL))
