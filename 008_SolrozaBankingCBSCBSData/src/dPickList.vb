@@ -789,6 +789,8 @@ Public Class dPickList
                          " AND BranchCode = " & BranchCode & _
                          " AND (Status IS NOT NULL AND " & GetIsNullForSQL() & "(Status,0) <> 9) "
 
+            Else
+                Return GetIccIbcRemittanceBill
             End If
             OpenDataTable(sQuery, GetIccIbcRemittanceBill)
 
@@ -1187,7 +1189,7 @@ Public Class dPickList
             Else
                 TrnDate = getBankWorkingDate()
                 sQuery = sQuery & "  AND " & GetIsNullForSQL() & "(Status,0)=0 AND TrnDate between '" & GetDateStringForSQL(TrnDate.AddMonths(-6)) & "' and '" & GetDateStringForSQL(TrnDate) & "' " & _
-                        " and InstrumentNumber not in (select InstrumentNumber from PayOrderReleaseMarking m where m.trndate=TrnDate and m.branchcode=branchcode) " & _
+                        " and InstrumentNumber not in (select InstrumentNumber from PayOrderReleaseMarking m where m.trndate=PayorderTransactions.TrnDate and m.branchcode=PayorderTransactions.BranchCode) " & _
                          " order by TrnDate,InstrumentNumber"
             End If
 
@@ -2052,6 +2054,7 @@ Public Class dPickList
     End Function
     ' Function Added for the frmApplicationIncome
     Public Function GetRegiondate(ByVal pDate As Object) As DataTable
+        GetRegiondate = New DataTable
         Try
             Dim sQuery As String = " Select RegionDate from RegionDateMst where Englishdate = '" & GetDateStringForSQL(pDate) & "' "
             OpenDataTable(sQuery, GetRegiondate)
