@@ -110,7 +110,7 @@ Public Class dPointerTransactions
             ' SET expressions read the row as it was before this update. The CASE therefore tests
             ' the old creditamount plus the new credit. With Amount 1000, credit so far 600 and
             ' pCrAmount 400, creditamount becomes 1000 and status becomes 1.
-            strQuery = "update pointertransactions set refdailydate='" & GetDateStringForSQL(tmpWorkDate, False) & "',creditamount=" & GetIsNullForSQL() & "(creditamount,0) + " & pCrAmount & ",status=case when creditamount + " & pCrAmount & " >=Amount then 1 else status end where auto=" & pAutoNo & " and trndate='" & GetDateStringForSQL(pTrnDate, False) & "' and branchcode=" & pBranchCode
+            strQuery = "update pointertransactions set refdailydate='" & GetDateStringForSQL(tmpWorkDate, False) & "',creditamount=" & GetIsNullForSQL() & "(creditamount,0) + " & pCrAmount & ",status=case when " & GetIsNullForSQL() & "(creditamount,0) + " & pCrAmount & " >=Amount then 1 else status end where auto=" & pAutoNo & " and trndate='" & GetDateStringForSQL(pTrnDate, False) & "' and branchcode=" & pBranchCode
             Call ExecuteQuery(strQuery, True, 180)
             UpdateCreditAmount = True
         Catch ex As Exception
