@@ -29,11 +29,18 @@ Public Class dPowerOfAttorney
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Dim row As DataRow
+            Dim lastAuto As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each row In rs.Rows
-                ' Only new rows get an Auto. It is taken per branch from rows already saved,
-                ' before UpdateDataTable writes anything.
+                ' Only new rows get an Auto. The first per branch is taken from rows already saved,
+                ' before UpdateDataTable writes anything; further new rows of that branch count up from it.
                 If row.RowState = DataRowState.Added Then
-                    row("Auto") = GetNextPowerOFAttAuto(CInt(row("BranchCode")))
+                    Dim branch As Integer = CInt(row("BranchCode"))
+                    If lastAuto.ContainsKey(branch) Then
+                        lastAuto(branch) = lastAuto(branch) + 1
+                    Else
+                        lastAuto(branch) = GetNextPowerOFAttAuto(branch)
+                    End If
+                    row("Auto") = lastAuto(branch)
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
