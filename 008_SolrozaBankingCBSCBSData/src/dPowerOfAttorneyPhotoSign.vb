@@ -79,7 +79,7 @@ Public Class dPowerOfAttorneyPhotoSign
             mSql = " SELECT a.*,u.AlphaCode,c.AcNo,c.Name " & _
                    " FROM PowerOfAttorneyPhotoSign a " & _
                    " LEFT OUTER JOIN Users U ON a.Opr=u.Code,PowerOfAttorney c " & _
-                   " WHERE a.PowerOfAttorneyAuto=c.Auto AND " & GetIsNullForSQL() & "(a.Authorised,0) <> 1 AND " & _
+                   " WHERE a.PowerOfAttorneyAuto=c.Auto AND a.BranchCode=c.BranchCode AND " & GetIsNullForSQL() & "(a.Authorised,0) <> 1 AND " & _
                    GetIsNullForSQL() & "(a.Status,0) <> 9 AND " & _
                    "c.BranchCode=" & pBranchCode
             mSql = mSql & mSqlN
