@@ -61,11 +61,11 @@ Public Class dProcessLock
         Try
             pUnlockReason = CStr(pUnlockReason & "").Replace(";", ":").Replace("'", "`")
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                ExecuteQuery("Update ProcessLock Set UnlockTime=sysdate,UnlockType=2,Status=1,unlockby=" & pUnlockBy & ",unlockreason='" & _
-                             IIf(pUnlockReason = "", "NULL", pUnlockReason) & "' where auto=" & pAuto)
+                ExecuteQuery("Update ProcessLock Set UnlockTime=sysdate,UnlockType=2,Status=1,unlockby=" & pUnlockBy & ",unlockreason=" & _
+                             IIf(pUnlockReason = "", "NULL", "'" & pUnlockReason & "'") & " where auto=" & pAuto)
             Else
-                ExecuteQuery("Update ProcessLock Set UnlockTime=getdate(),UnlockType=2,Status=1,unlockby=" & pUnlockBy & ",unlockreason='" & _
-                             IIf(pUnlockReason = "", "NULL", pUnlockReason) & "' where auto=" & pAuto)
+                ExecuteQuery("Update ProcessLock Set UnlockTime=getdate(),UnlockType=2,Status=1,unlockby=" & pUnlockBy & ",unlockreason=" & _
+                             IIf(pUnlockReason = "", "NULL", "'" & pUnlockReason & "'") & " where auto=" & pAuto)
             End If
             UpdateProcessToUnLock = True
         Catch ex As Exception
