@@ -68,7 +68,7 @@ Public Class dQISTransaction
              " and qisrecddate is null" &
              " and authorised=0" &
              " and duedate<='" & GetDateStringForSQL(CDate(vWorkingdate), False) & "'" &
-             " order by qismth,qisyr"
+             " order by qisyr,qismth"
 
       GetListForTransaction = OpenDataTable(sSQL, TableName, True)
     Catch exp As Exception
