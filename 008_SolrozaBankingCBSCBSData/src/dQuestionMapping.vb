@@ -35,13 +35,10 @@ Public Class dQuestionMapping
         Try
             mAuto = GetAutoNo()
             For Each mRow In rs.Rows
-                ' Auto is assigned here only on Oracle; on other database types, added rows are
-                ' saved with whatever Auto they already carry.
-                If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    If mRow.RowState = DataRowState.Added Then
-                        mRow("Auto") = mAuto
-                        mAuto = mAuto + 1
-                    End If
+                ' Added rows take consecutive Auto values after the current maximum.
+                If mRow.RowState = DataRowState.Added Then
+                    mRow("Auto") = mAuto
+                    mAuto = mAuto + 1
                 End If
             Next mRow
 
@@ -52,13 +49,15 @@ Public Class dQuestionMapping
     End Function
 
     ''' <summary>
-    ''' Builds a query only for Oracle and returns max Auto plus one, or 1 on an empty table.
+    ''' Returns max Auto plus one, or 1 on an empty table; isnull or nvl is chosen by database type.
     ''' </summary>
     Public Function GetAutoNo() As Integer
         Dim mQuery As String = ""
         Dim tempTable As New DataTable
         Try
-            If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+            If DBType = EnumClass.DataBaseTypeEnum.SQLServer Then
+                mQuery = " select isnull(max(Auto),0)+1 as Auto from QuestionMapping"
+            ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 mQuery = " select nvl(max(Auto),0)+1 as Auto from QuestionMapping"
             End If
 
