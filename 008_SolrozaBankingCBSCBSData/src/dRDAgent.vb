@@ -170,7 +170,7 @@ Public Class dRDAgent
                     Dim udcode As Integer
                     udcode = ExecuteScalar("select " & GetIsNullForSQL() & "(userdeptcode,0) from users where code=" & pSpr, True)
                     If udcode > 0 Then
-                        filterString = " and u.userdeptcode=" & udcode & " "
+                        filterString = " and operator in (select u.code from users u where u.userdeptcode=" & udcode & ") "
                     Else
 
                         Return New DataTable
