@@ -115,7 +115,7 @@ Public Class dRM_menulist_net
             Dim sSql As String
             IsFunctionAllow = True
 
-            sSql = "select code from RM_menulist_net where progid=" & pProgId & " and substring(userrights," & pUserLvl & ",1)='1'"
+            sSql = "select code from RM_menulist_net where progid=" & pProgId & " and " & GetSubStringForSQL() & "(userrights," & pUserLvl & ",1)='1'"
             rs = OpenDataTable(sSql, TableName, True)
             If rs.Rows.Count <= 0 Then
                 IsFunctionAllow = False
@@ -138,7 +138,7 @@ Public Class dRM_menulist_net
             ByVal pUserLevel As Short, ByVal pMenuType As Short) As Object
         Try
             Dim SQL As String
-            SQL = "select code from RM_menulist_net where substring(userrights," & pUserLevel & ",1)='1' order by code"
+            SQL = "select code from RM_menulist_net where " & GetSubStringForSQL() & "(userrights," & pUserLevel & ",1)='1' order by code"
             rs = OpenDataTable(SQL, TableName, True)
             Return rs
         Catch ex As Exception
