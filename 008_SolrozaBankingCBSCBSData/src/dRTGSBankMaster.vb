@@ -154,10 +154,10 @@ Public Class dRTGSBankMaster
                 ExecuteQuery(sQuery, True, 180S)
             End If
 
-            ' For each BankCode that has more than one row, only the row with the highest Auto is
-            ' deleted. A code that appears three times still has two rows after this runs.
-            sQuery = "delete from rtgsbankmasterMain  where auto in(select max(auto) from rtgsbankmasterMain " & _
-                     "group by bankcode having count(*) >1)"
+            ' For each BankCode, only the row with the lowest Auto is kept. Every other row with
+            ' that code is deleted.
+            sQuery = "delete from rtgsbankmasterMain  where auto not in(select min(auto) from rtgsbankmasterMain " & _
+                     "group by bankcode)"
             ExecuteQuery(sQuery, True, 180S)
 
 
