@@ -20,9 +20,11 @@ Public Class dRTGSChargesPattern
             If dt.Rows.Count <> 0 Then
                 If DBType = DataBaseTypeEnum.Oracle Then
                     For Each dRow As DataRow In dt.Rows
-                        ' On Oracle, every row in the table gets a fresh Auto from the sequence
+                        ' On Oracle, every new row in the table gets a fresh Auto from the sequence
                         ' before saving. On other databases, Auto is left as the caller set it.
-                        dRow("Auto") = GetNextSequenceValue("SEQ_RTGSChargesPattern")
+                        If dRow.RowState = DataRowState.Added Then
+                            dRow("Auto") = GetNextSequenceValue("SEQ_RTGSChargesPattern")
+                        End If
                     Next
                 End If
             End If
@@ -46,8 +48,8 @@ Public Class dRTGSChargesPattern
     Public Function CheckRecord(ByVal pFromTime As Integer, ByVal pToTime As Integer) As Integer
         Try
             ' Counts active slots only. The times are integers and are compared numerically.
-            CheckRecord = ExecuteScalar("select count(*) from RTGSChargesPattern  where Status = 0 and ((FromTime >= " & pFromTime & " and " & pFromTime & " < ToTime) or " _
-                                        & " (FromTime > " & pToTime & "and " & pToTime & " <= ToTime))", True)
+            CheckRecord = ExecuteScalar("select count(*) from RTGSChargesPattern  where Status = 0 and (FromTime < " & pToTime & " and " _
+                                        & pFromTime & " < ToTime)", True)
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "CheckRecord", gModuleName, True)
         End Try
