@@ -22,9 +22,11 @@ Public Class dRTGSHolidayMaster
             If dt.Rows.Count <> 0 Then
                 If DBType = DataBaseTypeEnum.Oracle Then
                     For Each dRow As DataRow In dt.Rows
-                        ' On Oracle, every row in the table gets a fresh Auto from the sequence
+                        ' On Oracle, each newly added row gets a fresh Auto from the sequence
                         ' before saving.
-                        dRow("Auto") = GetNextSequenceValue("SEQ_RTGSHolidayMaster")
+                        If dRow.RowState = DataRowState.Added Then
+                            dRow("Auto") = GetNextSequenceValue("SEQ_RTGSHolidayMaster")
+                        End If
                     Next
                 End If
             End If
