@@ -220,7 +220,7 @@ Public Class dRTGSOutTransactions
             ' last nine characters of BranchRefNo.
             If Len(Trim(Str(pBranchReNo))) <> 13 Then
                 If DBType = DataBaseTypeEnum.ORACLE Then
-                    Sql = " select * from rtgsouttransactions where substr(BranchRefNo,-9) = rpad(trim(cast(" & pBranchReNo & " as char(9))),9,'0')"
+                    Sql = " select * from rtgsouttransactions where substr(BranchRefNo,-9) = lpad(trim(cast(" & pBranchReNo & " as char(9))),9,'0')"
                 Else
                     Sql = " select * from rtgsouttransactions where right(BranchRefNo,9) = Right('000000000' + rtrim(ltrim(convert(char(9)," & pBranchReNo & "))),9)"
                 End If
@@ -361,7 +361,7 @@ Public Class dRTGSOutTransactions
             Dim pRTGSMinimumAmount As Object
             Dim pAmount As Double
             Dim strSql As String
-            strSql = "Select RTGSMinLimt from RTGSParameter where Status <> 9"
+            strSql = "Select RTGSMinLimit from RTGSParameter where Status <> 9"
             pRTGSMinimumAmount = ExecuteScalar(strSql, True)
 
             ' A null or non-numeric minimum gives 0.
@@ -431,7 +431,7 @@ Public Class dRTGSOutTransactions
             ' Here the pattern text is ChargeCode, then '^', then ChargesNo. A caller splitting on
             ' '^' must take the parts in this order. The same hour window rule applies: from
             ' fromtime up to but not including totime.
-            Sql = "SELECT case " & GetIsNullForSQL() & "(ChargeCode,'') when '' then ''  else ChargeCode +'^'+cast(ChargesNo as varchar) End As ChargesPattern " & _
+            Sql = "SELECT case " & GetIsNullForSQL() & "(ChargeCode,'') when '' then ''  else ChargeCode " & IIf(DBType = DataBaseTypeEnum.ORACLE, "||'^'||", "+'^'+") & "cast(ChargesNo as varchar) End As ChargesPattern " & _
                   " FROM RTGSChargesPattern where status = 0 and " & Now.Hour & " between fromtime and totime-1"
             pChargesPattern = ExecuteScalar(Sql, True)
             ' When no pattern matches or it is blank, control falls out of the Try and the
