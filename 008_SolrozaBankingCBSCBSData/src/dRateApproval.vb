@@ -126,8 +126,8 @@ Public Class dRateApproval
 
     Public Function GetRateApproveReqStatus(ByVal pOprUserId As String) As DataTable
         Try
-            Dim sSQL As String = "SELECT AutoId,TrnDate,AcNo,PartyName,SuggestedBuyingRate,ApprovRate,AuthRemarks,Status,AuthoInd FROM FRateApproval"
-            GetRateApproveReqStatus = OpenDataTable(sSQL, "", True)
+            Dim sSQL As String = "SELECT AutoId,TrnDate,AcNo,PartyName,SuggestedBuyingRate,ApprovRate,AuthRemarks,Status,AuthoInd FROM FRateApproval where OprUserId = @p0"
+            GetRateApproveReqStatus = OpenParamTable("", sSQL, pOprUserId)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRateApproveReqStatus", gModuleName, True)
         End Try
@@ -159,7 +159,7 @@ Public Class dRateApproval
             Dim sSQL As String = "Select opruserid as AlphaCode,PartyName as Name,* " & _
                         " From " & TableName & " where " & GetIsNullForSQL() & "(AuthoInd,0) = 0 "
             sSQL += " and BranchCode = " & pBranchCode & " "
-            sSQL += " and TrnDate = '" & pTrnDate & "' "
+            sSQL += " and TrnDate = '" & GetDateStringForSQL(pTrnDate, False) & "' "
             sSQL += " order by autoid"
             GetListForAuthorisation = OpenDataTable(sSQL, TableName, True)
         Catch ex As Exception
