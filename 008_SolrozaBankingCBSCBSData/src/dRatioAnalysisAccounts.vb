@@ -92,38 +92,38 @@ Public Class dRatioAnalysisAccounts
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then InterestIncome = CDec(rs)
             Dim operatingIncome As Decimal = 0
             ' Codes 1 to 7 pick the accounts summed for each figure, in the order declared here.
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=1) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=1 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then operatingIncome = CDec(rs)
 
             Dim InterestExpense As Decimal = 0
 
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=2) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=2 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then InterestExpense = CDec(rs)
 
             Dim othercharges As Decimal = 0
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=3) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=3 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then othercharges = CDec(rs)
 
             Dim treasuryprofite As Decimal = 0
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=4) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=4 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then treasuryprofite = CDec(rs)
 
             Dim jpsexpense As Decimal = 0
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=5) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=5 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then jpsexpense = CDec(rs)
 
             Dim hdcexpense As Decimal = 0
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=6) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=6 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then hdcexpense = CDec(rs)
 
             Dim pelexpense As Decimal = 0
-            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=7) ", True)
+            rs = ExecuteScalar(" select sum(clearbalance) from glpl where acno in (select acno from RatioAnalysisAccounts where code=7 and isnull(status,0) <> 9) ", True)
 
             If Not rs Is Nothing AndAlso Not IsDBNull(rs) Then pelexpense = CDec(rs)
             Dim totalDeposits As Decimal = 0
