@@ -168,6 +168,7 @@ Public Class dReceiptPayment
         Dim lFound As Boolean
         Try
             dtMain = Me.GetRecord(CurrencyDate, RefNo, Type)
+            lFound = dtMain.Rows.Count <> 0
             If lFound Then
                 dtMain.Rows(0).Delete()
                 UpdateDataTable(dtMain)
