@@ -162,7 +162,9 @@ Public Class dRemarks : Inherits DataCommon
                 ' example, an account opened on day 1 qualifies from day 32 on.
                 sSQL.Append(" select customernumber,acno,branchcode into " & auxtable & " from accounts where basetype=2  and dateadd(d,30,openingdate)  < '" & Me.GetDateStringForSQL(workingDate) & "' ")
                 sSQL.Append(" and actype in (select code from accounttype where AcOpenWithoutKYC=2 and AllowedToOpenOnlyOneAc=1); ")
-                sSQL.Append(" insert into remarks select branchcode,acno,0,'No-Frills Account having other saving accounts.',103,0  from " & auxtable & " ; ")
+                sSQL.Append(" insert into remarks select t.branchcode,t.acno,0,'No-Frills Account having other saving accounts.',103,0  from " & auxtable & " t ")
+                sSQL.Append(" where exists (select 1 from accounts a inner join accounttype at on a.basetype=2 and a.basetype = at.basetype and a.actype = at.code ")
+                sSQL.Append(" and a.currencycode = at.currencycode and isnull(at.AcOpenWithoutKYC,0) =0 where a.customernumber = t.customernumber and a.acno <> t.acno) ; ")
 
                 ' Marks each other basetype 2 account of the same customer whose type has
                 ' AcOpenWithoutKYC null or 0. The remark names the no-frills account number.
