@@ -92,7 +92,7 @@ Partial Public Class dSTRCashTransfer
                 " select left(isnull('INP','') + space(3),3) +  " + _
                 "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                 "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                "   left (isnull('000001','') + space(6),6)  + " + _
                 "     left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) +  " + _
                 "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) +   " + _
                 "  left (isnull('A','') + space(1),1) +  " + _
@@ -106,8 +106,8 @@ Partial Public Class dSTRCashTransfer
                 "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                 "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                 "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " + _
-                "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                 " left (isnull('', '') + space(10),10) + " + _
                 "  left (isnull('','') + space(20),20) +  " + _
                 "  left (isnull('','') + space(20),20) +  " + _
@@ -147,7 +147,7 @@ Partial Public Class dSTRCashTransfer
                 " select Distinct left(isnull('INP','') + space(3),3) +  " + _
                 "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                 "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                "   left (isnull('000001','') + space(6),6)  + " + _
                 "     left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) +  " + _
                 "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) +   " + _
                 "  left (isnull('A','') + space(1),1) +  " + _
@@ -161,8 +161,8 @@ Partial Public Class dSTRCashTransfer
                 "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                 "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                 "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " + _
-                "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                 " left (isnull('', '') + space(10),10) + " + _
                 "  left (isnull('','') + space(20),20) +  " + _
                 "  left (isnull('','') + space(20),20) +  " + _
@@ -186,7 +186,7 @@ Partial Public Class dSTRCashTransfer
                 "  left (isnull(C.OffPhone2, '') + space(30),30) as  Col1  " + _
                 " From Accounts a left outer join (select acno from  CBSTRN Group by acno ) t on" + _
                 " t.acno=a.acno  " + _
-                " left outer join JointNames j  on t.acno = j.acno  and isnull(j.status,0) <> 9  " + _
+                " left outer join JointNames j  on a.acno = j.acno  and isnull(j.status,0) <> 9  " + _
                 " left outer join Customer C on j.CustNo = c.code " + _
                 " left outer join Occupation O on c.Occupation =o.code and o.langid = 'EN-Us' " + _
                 "  left outer join Country co  on c.Country =co.code and co.LangId = 'en-Us' " + _
@@ -203,7 +203,7 @@ Partial Public Class dSTRCashTransfer
                     sqlstr = sqlstr & " select Distinct left(isnull('INP','') + space(3),3) +  " + _
                     "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                     "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                    "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                    "   left (isnull('000001','') + space(6),6)  + " + _
                     "     left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) +  " + _
                     "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) +   " + _
                     "  left (isnull('B','') + space(1),1) +  " + _
@@ -217,8 +217,8 @@ Partial Public Class dSTRCashTransfer
                     "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                     "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                     "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " + _
-                    "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                    "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                    "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                    "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                     " left (isnull('', '') + space(10),10) + " + _
                     "  left (isnull('','') + space(20),20) +  " + _
                     "  left (isnull('','') + space(20),20) +  " + _
@@ -254,7 +254,7 @@ Partial Public Class dSTRCashTransfer
                     sqlstr = sqlstr & " select Distinct left(isnull('INP','') + space(3),3) +  " + _
                     "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                     "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                    "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                    "   left (isnull('000001','') + space(6),6)  + " + _
                     "     left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) +  " + _
                     "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) +   " + _
                     "  left (isnull('B','') + space(1),1) +  " + _
@@ -268,8 +268,8 @@ Partial Public Class dSTRCashTransfer
                     "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                     "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                     "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " + _
-                    "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                    "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                    "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                    "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                     " left (isnull('', '') + space(10),10) + " + _
                     "  left (isnull('','') + space(20),20) +  " + _
                     "  left (isnull('','') + space(20),20) +  " + _
@@ -293,7 +293,7 @@ Partial Public Class dSTRCashTransfer
                     "  left (isnull(C.OffPhone2, '') + space(30),30) as  Col1  " + _
                     " From Accounts a left outer join (select acno from  CBSTRN Group by acno ) t on" + _
                     " t.acno=a.acno   " + _
-                    " left outer join signatories j  on t.acno = j.acno  and isnull(j.status,0) <> 9  " + _
+                    " left outer join signatories j  on a.acno = j.acno  and isnull(j.status,0) <> 9  " + _
                     " ,Customer C "
                     ' This continues the FROM clause begun above. Customer C is comma-joined,
                     ' so the Occupation and Country outer joins attach to C. The WHERE clause
@@ -318,7 +318,7 @@ Partial Public Class dSTRCashTransfer
                  "  select Distinct left(isnull('INP','') + space(3),3) +  " + _
                  "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                  "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                 "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                 "   left (isnull('000001','') + space(6),6)  + " + _
                  "     left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) +  " + _
                  "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),t.acno))),20) +   " + _
                  "  left (isnull('D','') + space(1),1) +  " + _
@@ -332,8 +332,8 @@ Partial Public Class dSTRCashTransfer
                  "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                  "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                  "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'  " + _
-                 "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                 "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                 "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                 "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                  " left (isnull('', '') + space(10),10) + " + _
                  "  left (isnull('','') + space(20),20) +  " + _
                  "  left (isnull('','') + space(20),20) +  " + _
@@ -353,7 +353,7 @@ Partial Public Class dSTRCashTransfer
                  "  left (isnull(C.OfficeAddress3, '') + space(45),45) +  " + _
                  "  left (isnull(C.OffCity, '') + space(45),45) + " + _
                  " left (isnull('', '') + space(45),45) + " + _
-                 " right (isnull(C.Offpin,'') + space(6),6) + " + _
+                 " left (isnull(C.Offpin,'') + space(6),6) + " + _
                  "  left (isnull(C.OffPhone2, '') + space(30),30) as  Col1  " + _
                  " From Accounts a " + _
                  ",(select acno from  CBSTRN Group by acno )t  " + _
@@ -365,7 +365,7 @@ Partial Public Class dSTRCashTransfer
                  " select Distinct left(isnull('INP','') + space(3),3) +  " + _
                  "   Right('00' + rtrim(ltrim(convert(char(2),'" + MonStr + "'))),2) +   " + _
                  "   Right('0000' + rtrim(ltrim(convert(char(4),'" + YearStr + "'))),4) +   " + _
-                 "   left (isnull(STR('000001', 6),'') + space(6),6)  + " + _
+                 "   left (isnull('000001','') + space(6),6)  + " + _
                  "     left((select isnull(BsrCode,'') from Branchmaster where code = c.branchcode) + space(7),7) +  " + _
                  "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),j.acno))),20) +   " + _
                  "  left (isnull('E','') + space(1),1) +  " + _
@@ -379,8 +379,8 @@ Partial Public Class dSTRCashTransfer
                  "  left (isnull(C.Sex,'') + space(1),1) +  " + _
                  "  Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +  " + _
                  "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " + _
-                 "    when c.ElectroCard <> 'Null' Then 'B' " + _
-                 "   When c.pan <> 'Null' then 'C' end, 'Z')  + " + _
+                 "    when Isnull(c.ElectroCard,'') <> '' Then 'B' " + _
+                 "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " + _
                  " left (isnull('', '') + space(10),10) + " + _
                  "  left (isnull('','') + space(20),20) +  " + _
                  "  left (isnull('','') + space(20),20) +  " + _
@@ -400,7 +400,7 @@ Partial Public Class dSTRCashTransfer
                  "  left (isnull(C.OfficeAddress3, '') + space(45),45) +  " + _
                  "  left (isnull(C.OffCity, '') + space(45),45) + " + _
                  " left (isnull('', '') + space(45),45) + " + _
-                 " right (isnull(C.Offpin,'') + space(6),6) + " + _
+                 " left (isnull(C.Offpin,'') + space(6),6) + " + _
                  "  left (isnull(C.OffPhone2, '') + space(30),30) as  Col1  " + _
                  " From (select acno from  CBSTRN Group by acno ) t  " + _
                  " inner join (select s.acno,m.custno from SuretyAccount s,suretymaster m " + _
