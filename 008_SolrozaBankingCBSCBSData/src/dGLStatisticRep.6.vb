@@ -120,13 +120,14 @@ Partial Public Class dGLStatisticRep
             If Dt.Rows.Count > 0 Then
                 With Dt
                     'Fetching Report Title & Sub Title
-                    strRTitle = (DecodeFormat(.Rows(0)("Title").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRDescr = (DecodeFormat(.Rows(0)("Descr").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRepHd = (DecodeFormat(.Rows(0)("REPHEADER").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRepFtr = (DecodeFormat(.Rows(0)("REPFOOTER").Value & "", RepDate, mBankNm, mBranchnm))
+                    strRTitle = (DecodeFormat(.Rows(0)("Title") & "", RepDate, mBankNm, mBranchnm))
+                    strRDescr = (DecodeFormat(.Rows(0)("Descr") & "", RepDate, mBankNm, mBranchnm))
+                    strRepHd = (DecodeFormat(.Rows(0)("REPHEADER") & "", RepDate, mBankNm, mBranchnm))
+                    strRepFtr = (DecodeFormat(.Rows(0)("REPFOOTER") & "", RepDate, mBankNm, mBranchnm))
                 End With
             End If
             Dt = Nothing
+            Return True
         Catch ex As Exception
             Return False
         End Try
