@@ -33,7 +33,7 @@ Public Class dJointNames
             ' Numbering uses the branch of the first row, so the table needs at least one row and
             ' all added rows should share that branch. Example: if the branch's highest Auto is
             ' 41, two new rows get 42 and 43.
-            lngAuto = GetNextJointAuto(rs.Rows(0)("BranchCode"))
+            lngAuto = GetNextJointAuto(rs.Rows(0)("BranchCode", If(rs.Rows(0).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)))
             For Each dr In rs.Rows
                 ' Modified and unchanged rows keep the Auto they already have.
                 If dr.RowState = DataRowState.Added Then
