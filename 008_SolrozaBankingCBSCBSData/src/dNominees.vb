@@ -33,7 +33,7 @@ Public Class dNominees
             If rs.Rows.Count <= 0 Then Exit Function
             ' Added rows take consecutive Auto values, for example 42, 43 and 44 when the branch
             ' maximum is 41. Modified rows keep their Auto.
-            Dim Auto As Integer = GetNextNomineeAuto(rs.Rows(0).Item("BranchCode"))
+            Dim Auto As Integer = GetNextNomineeAuto(rs.Rows(0).Item("BranchCode", If(rs.Rows(0).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)))
             Dim RItemNO As Integer = objDRunningNumbers.NextNumber(RunningNumbersEnum.NomineeNo)
             For Each rw As DataRow In rs.Rows
                 If rw.RowState = DataRowState.Added Then
