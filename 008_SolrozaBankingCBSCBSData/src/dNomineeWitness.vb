@@ -25,7 +25,7 @@ Public Class dNomineeWitness
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             If rs.Rows.Count <= 0 Then Exit Function
-            Dim Auto As Integer = GetNextNomineeWitnessAuto(rs.Rows(0).Item("BranchCode"))
+            Dim Auto As Integer = GetNextNomineeWitnessAuto(rs.Rows(0).Item("BranchCode", If(rs.Rows(0).RowState = DataRowState.Deleted, DataRowVersion.Original, DataRowVersion.Default)))
             For Each rw As DataRow In rs.Rows
                 If rw.RowState = DataRowState.Added Then
                     rw("Auto") = Auto
