@@ -182,7 +182,7 @@ Public Class dInsurancePremiumRequest
         Try
             ' No date filter: covers every processed, live request whose daily transaction is
             ' authorised and has a null or zero status.
-            Dim sSQL As String = "select i.* from dailytransactions d inner join  insurancepremiumrequest  i on d.auto = i.dailyauto and d.branchcode =i.branchcode and d.trndate =i.recdate where insurancetype =" & bytInsuranceType & " and isprocess=1 and i.status =0  and d.authorised=1  and isnull(d.status,0) =0"
+            Dim sSQL As String = "select i.* from dailytransactions d inner join  insurancepremiumrequest  i on d.auto = i.dailyauto and d.branchcode =i.branchcode and d.trndate =i.recdate where insurancetype =" & bytInsuranceType & " and isprocess=1 and i.status =0  and d.authorised=1  and " & GetIsNullForSQL() & "(d.status,0) =0"
             Dim myTable As DataTable = OpenDataTable(sSQL)
             Return myTable
         Catch ex As Exception
