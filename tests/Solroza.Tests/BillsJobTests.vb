@@ -415,6 +415,10 @@ Public Class BillsJobTests
             .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
         Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
         Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
+        ' Nothing of it used yet (its used amount is stored blank): all 200000 reads as available.
+        Dim nLimits As Short, totalLmt As Double, availLmt As Double
+        limit.GetLimitEntryTimeDtl(bgAc, nLimits, totalLmt, availLmt)
+        Assert.Equal({1.0, 200000.0, 200000.0}, {CDbl(nLimits), totalLmt, availLmt})
 
         ' A guarantee of 100000 for 6 months with 10% margin from the SB account, entered and passed: the
         ' limit is used, the margin of 10000 recorded and the contra pair posted (Dr asset, Cr liability).
