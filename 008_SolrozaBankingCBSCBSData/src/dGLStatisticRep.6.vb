@@ -174,7 +174,7 @@ Partial Public Class dGLStatisticRep
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
 
                     ElseIf UCase(Mid(strField, 2)) = "REPMONTH" Then
-                        strTemp = Format(mRepDate, "MMMM")
+                        strTemp = Format(CDate(mRepDate), "MMMM")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "REPYEAR" Then
                         strTemp = Format(CDate(mRepDate), "yyyy")
