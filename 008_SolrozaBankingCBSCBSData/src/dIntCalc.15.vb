@@ -38,7 +38,7 @@ Partial Public Class dIntCalc
 
                 ExecuteQuery(mSql, cn, tnx)
 
-                mSql = "truncate table InterestCalcHistory"
+                mSql = "delete from InterestCalcHistory"
                 ExecuteQuery(mSql, cn, tnx)
 
             Else '--- Ms SQL Query 
@@ -189,7 +189,9 @@ Partial Public Class dIntCalc
                 mSql = mSql + " and i.IntAppFrom=1 and i.SingleIntAppBranch=" & pBranchCode & " "
             End If
 
-            mSql += " order by i.EntryDate,i.AutoNo"
+            If Not pCountOnly Then
+                mSql += " order by i.EntryDate,i.AutoNo"
+            End If
 
             Return OpenDataTable(mSql, "", True)
 
