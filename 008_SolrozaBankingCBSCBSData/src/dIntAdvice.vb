@@ -382,11 +382,11 @@ Partial Public Class dIntAdvice
                 SQLStr = " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                              " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                             "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
-                             " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
-                             " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
-                             "  (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
-                             " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5, " & _
+                             "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
+                             " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
+                             " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
+                             "  (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
+                             " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5, " & _
                              " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                              "b.StartingDate , b.EndingDate, " & _
                              " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
@@ -401,11 +401,11 @@ Partial Public Class dIntAdvice
                 SQLStr = " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                             "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                             " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                            "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                            " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                            " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                            " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                            " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                            "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                            " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                            " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                            " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                            " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
                             " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                             "b.StartingDate , b.EndingDate, " & _
                             " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
@@ -440,11 +440,11 @@ Partial Public Class dIntAdvice
                 mSQLStr = mSQLStr & " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                              "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                              " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                             "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
-                             " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             "  oldrate1 =(select top 1 isnull(rate1,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate2 =(select top 1 isnull(rate2,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate3 =(select top 1 isnull(rate3,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate4 =(select top 1 isnull(rate4,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
+                             " oldrate5 =(select top 1 isnull(rate5,0) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = dateadd(Day,-1,b.startingdate)), " & _
                              " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                              "b.StartingDate , b.EndingDate, " & _
                              " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
@@ -458,11 +458,11 @@ Partial Public Class dIntAdvice
                 mSQLStr = mSQLStr & " select c.acno,c.name,e.resaddress1,e.resaddress2,e.resaddress3,e.rescity,e.respin," & _
                            "b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                            " b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, 0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                           "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
-                           " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
-                           " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
-                           "  (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
-                           " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5, " & _
+                           "  (select max(nvl(rate1,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate1 , " & _
+                           " (select max(nvl(rate2,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate2 , " & _
+                           " (select max(nvl(rate3,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate3 , " & _
+                           "  (select max(nvl(rate4,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate4 , " & _
+                           " (select max(nvl(rate5,0)) from IntRateMaster d where acno = c.acno and d.ratetype = b.ratetype and endingdate = b.startingdate - 1 and rownum < 2) As oldrate5, " & _
                            " 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, " & _
                            "b.StartingDate , b.EndingDate, " & _
                            " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq, c.CurrencyCode " & _
