@@ -11,7 +11,7 @@ Partial Public Class dIntCalc
             ' kept.
             Dim query As String = "delete from interestcalchistory where reportdesc='" & Replace(pReportDesc, "'", "''") & "' and auto > 0 "
             ExecuteQuery(query, True)
-
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteIntCalcData", gModuleName)
 
