@@ -66,6 +66,8 @@ Public Class InterestJobTests
             ' The credit is an interest-applied voucher (type 1010, as the savings interest certificate reads it).
             Assert.Equal(1010, CInt(Rows("select vouchertype from dailytransactions where crdr = 3 and particulars like 'Normal Cr. Int.%' and acno = " & sb).Rows(0)(0)))
         Next
+        ' Clearing a calculation's stored history by its report description reports the deletion as done.
+        Assert.True(New bIntCalc().DeleteIntCalcData("J18 QUARTER"))
 
         ' A cash-credit account (type 40, base type 4) drawn 30000 within its limit of 50000, at a debit
         ' rate of 12% from 1-Oct-2026: its debit interest of the 18 days to 31-Dec is worked out on the
