@@ -202,7 +202,7 @@ Public Class dJointNames
         Try
             Dim rs As DataTable
             Dim strSql As String
-            strSql = "select AcNo,Name,CustNo,BirthDate  "
+            strSql = "select AcNo,Name,CustNo  "
             If mShowSecondDate = True Then
                 strSql = strSql & " , (Select RegionDate from RegionDateMst where Englishdate = BirthDate) as BirthDate "
             Else
