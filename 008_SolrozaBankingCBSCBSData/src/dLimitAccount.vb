@@ -46,12 +46,18 @@ Public Class dLimitAccount
 		' Date Created  :   11/07/07
 		' ***********************************************************************************************
 		Try
+			Dim lastNo As New Dictionary(Of Double, Short)
+			Dim iNo As Short
 
-			' Each number is read from saved rows only. Other added rows in the same table are not
-			' counted when the next number is worked out.
+			' Each number is read from saved rows and from rows numbered earlier in this call.
 			For Each objRow As DataRow In rs.Rows
 				If objRow.RowState = DataRowState.Added Then
-					objRow.Item("LimitNumber") = GetNextLimitNo(objRow.Item("AcNo"))
+					iNo = GetNextLimitNo(objRow.Item("AcNo"))
+					If lastNo.ContainsKey(CDbl(objRow.Item("AcNo"))) AndAlso lastNo(CDbl(objRow.Item("AcNo"))) >= iNo Then
+						iNo = CShort(lastNo(CDbl(objRow.Item("AcNo"))) + 1)
+					End If
+					lastNo(CDbl(objRow.Item("AcNo"))) = iNo
+					objRow.Item("LimitNumber") = iNo
 				End If
 			Next
 			Return UpdateDataTable(rs, True)
@@ -292,9 +298,9 @@ EmptyDT:        objDT = Nothing
 				' Drawing power here is net of frozen amounts whose period covers the working
 				' date; frozen rows must have authorised = 1 and must not be deleted.
 				strQuery = "select sum(amount) as totlmt,nvl(sum(drawingpower),0)" & _
-				"-nvl(Sum((select nvl(sum(frozenamount),0) from frozenlimit f where f.acno=" & pAcno & " and '" & GetDateStringForSQL(dWorkingDate, False) & "'" & _
+				"-nvl(max((select nvl(sum(frozenamount),0) from frozenlimit f where f.acno=" & pAcno & " and '" & GetDateStringForSQL(dWorkingDate, False) & "'" & _
 				" between f.frozenfrom and f.frozenupto and f.authorised=1 and nvl(f.status,0)<>9)),0)" & _
-				" as totdp, sum(stockvalue) as totstock, sum((select nvl(sum(insuranceamount),0) from insurancemaster i where acno=" & pAcno & " and nvl(i.status,0)<>9 " & strCondition & ")) insamt, " & sFields & _
+				" as totdp, sum(stockvalue) as totstock, max((select nvl(sum(insuranceamount),0) from insurancemaster i where acno=" & pAcno & " and nvl(i.status,0)<>9 " & strCondition & ")) insamt, " & sFields & _
 				"   from LimitAccount l where acno=" & pAcno & " and nvl(status,0)<>9 and l.authorised=0  " & strCondition1 & " "
 			Else
 				strQuery = "select sum(amount) as totlmt,"
@@ -690,12 +696,12 @@ EmptyDT:        objDT = Nothing
 				sConditonforDP = sConditonforDP & " and l.acno in (select acno from TodayStmtPrnAcs where status = 0)  and a.acno not in(select Acno from IOReturn where status <> 9) "
 			End If
 			If DBType = DataBaseTypeEnum.Oracle Then
-				strSubQuery = " select l.acno,sum(amount) as limit, min(renewaldate) as lmtrenewaldate ,nvl(sum(drawingpower),0)-nvl(sum((select NVL(sum(frozenamount),0)  " & _
+				strSubQuery = " select l.acno,sum(amount) as limit, min(renewaldate) as lmtrenewaldate ,nvl(sum(drawingpower),0)-nvl(max((select NVL(sum(frozenamount),0)  " & _
 								 " from frozenlimit f where f.acno between " & pFromAc & " and " & pToAc & " " & _
 								 " and '" & GetDateStringForSQL(pWorkingDate, False) & "' between f.frozenfrom and f.frozenupto and " & _
 								 "  f.authorised=1 and nvl(f.status,0)<>9)),0) as drawingpower, " & _
 								 "min(docrenewaldate) as docrenewaldate,  " & _
-								 "sum((select nvl(sum(insuranceamount),0) from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
+								 "max((select nvl(sum(insuranceamount),0) from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
 								 " nvl(i.status,0)<>9  and i.renewaldate is not null and i.renewaldate>='" & GetDateStringForSQL(pWorkingDate, False) & "')) insurance , " & _
 								 " (select min(i.renewaldate)  from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
 								 " nvl(i.status,0)<>9  and i.renewaldate is not null and i.renewaldate>='" & GetDateStringForSQL(pWorkingDate, False) & "') insrenewaldate " & _
@@ -819,12 +825,12 @@ EmptyDT:        objDT = Nothing
 				End If
 			End If
 			If DBType = DataBaseTypeEnum.Oracle Then
-				strSubQuery = " select l.acno,sum(amount) as limit, min(renewaldate) as lmtrenewaldate ,nvl(sum(drawingpower),0)-nvl(sum((select NVL(sum(frozenamount),0)  " & _
+				strSubQuery = " select l.acno,sum(amount) as limit, min(renewaldate) as lmtrenewaldate ,nvl(sum(drawingpower),0)-nvl(max((select NVL(sum(frozenamount),0)  " & _
 					" from frozenlimit f where f.acno between " & pFromAc & " and " & pToAc & " " & _
 					" and '" & GetDateStringForSQL(pWorkingDate, False) & "' between f.frozenfrom and f.frozenupto and " & _
 					"  f.authorised=1 and nvl(f.status,0)<>9)),0) as drawingpower, " & _
 					"min(docrenewaldate) as docrenewaldate,  " & _
-					"sum((select nvl(sum(insuranceamount),0) from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
+					"max((select nvl(sum(insuranceamount),0) from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
 					" nvl(i.status,0)<>9  and i.renewaldate is not null and i.renewaldate>='" & GetDateStringForSQL(pWorkingDate, False) & "')) insurance , " & _
 					" (select min(i.renewaldate)  from insurancemaster i where acno between " & pFromAc & " and " & pToAc & " and  " & _
 					" nvl(i.status,0)<>9  and i.renewaldate is not null and i.renewaldate>='" & GetDateStringForSQL(pWorkingDate, False) & "') insrenewaldate ," & _
