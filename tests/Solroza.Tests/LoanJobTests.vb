@@ -149,6 +149,9 @@ Public Class LoanJobTests
         Assert.True(pcBack.GetRecord(pc.Auto_Renamed))
         Assert.Equal(left, pcBack.Amount)
         Assert.True(pcBack.CheckAcNoExitsInPrecloser(CLng(loan)))
+
+        ' The fixed-then-floating rate patterns are listed from their table.
+        Assert.NotNull(New bLoanRatePatternFixedFloat().GetList())
     End Sub
 
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the
