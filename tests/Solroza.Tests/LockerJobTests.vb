@@ -43,6 +43,9 @@ Public Class LockerJobTests
             visit.strPassword = "J27KEY"
             Assert.True(visit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Assert.Equal(1, visit.GetList(1001, acno).Rows.Count)
+            Dim openSince As Object = Nothing
+            Assert.True(New bLockerOperation().IsLockerOpenForOperation(acno, 1001, openSince))
+            Assert.Equal(WorkingDate.AddHours(11), CDate(openSince))
 
             ' An extra operation entered on the locker's charges (free, so no voucher) and passed by the
             ' checker, not by its maker; the locker account counts it.
