@@ -186,7 +186,7 @@ Public Class dNpaCal
 						" (select acno,min(renewalDate) as limitrenDate, min(docrenewaldate) as docrendate," & _
 						"sum(drawingpower) as dpower ,min(stockrenewaldate) as stockrendate,sum(nvl(amount,0)) as LimitAmount from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 group by acno) " & _
 						" l on (am.acno =l.acno) ,accounts s,accounttype t ,Customer c " & _
-						" where s.customernumber=c.code and am.acno = s.acno and s.actype = t.code " & _
+						" where s.customernumber=c.code and am.acno = s.acno and s.actype = t.code and t.currencycode = s.currencycode " & _
 						" and (am.clearbalance < 0 or am.npacode >1 or (am.clearbalance >=0 and " & GetIsNullForSQL() & "(am.Interestind7,0) <> 0)) and s.basetype in(4, 5) and " & GetIsNullForSQL() & "(s.status,0) <> 9 "
 			End If
 
