@@ -177,8 +177,9 @@ Partial Public Class dPRTProcess
         Dim MAWC_Temp As String = ""
         Try
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                MAWC_Temp = "FDBALCER"
-                ' Create Table As fails if FDBALCER is already there, so it is removed first.
+                ' Each call gets its own table name, so concurrent sessions never share one table.
+                MAWC_Temp = "FDBALCER" & Guid.NewGuid().ToString("N").Substring(0, 22).ToUpper()
+                ' Create Table As fails if the table is already there, so it is removed first.
                 DeleteDummyTable(MAWC_Temp)
                 ' The balance here is the deposit amount, not a balance found on StDate. A deposit
                 ' is kept if it was made on or before StDate and either is not status 9 or was
