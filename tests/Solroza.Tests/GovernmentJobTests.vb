@@ -40,6 +40,8 @@ Public Class GovernmentJobTests
             pn = New bOLTASPayNature With {.Code = n(0), .Descr = n(1), .Operator_Renamed = 1, .NodeId = 3}
             Assert.True(pn.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Next
+        ' A pay nature under a code already taken is not saved, and the save says so.
+        Assert.ThrowsAny(Of Exception)(Function() New bOLTASPayNature With {.Code = "192", .Descr = "SALARY ARREARS", .Operator_Renamed = 1, .NodeId = 3}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(2, New bOLTASMinorHead().GetList(EnumClass.myListOptions.ByDescr).Select("code in (200, 300)").Length)
         Dim gh As New bGovernmentHead
         If Not gh.GetRecord(30, Nothing) Then
