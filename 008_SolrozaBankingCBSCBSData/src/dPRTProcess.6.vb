@@ -61,6 +61,7 @@ Partial Public Class dPRTProcess
          query = " Update " & TableName & "  set m.PrintVoucher = 1 where  m.authorised=1 and auto between " & sRecno & " and " & Erecno & "  and "
        End If
      End If
+     If UpdateFlg And (pPO_DD_All = 1 Or pPO_DD_All = 2) Then query = query & " m.vouchertype = " & IIf(pPO_DD_All = 1, 3, 2) & " and "
 
      ' Type 30 selects status 1 rows of type 2. Other positive types select status 0 rows of that
      ' type. A value of -1 keeps typed rows, and untyped rows only when VoucherTakenFrom is 192.
