@@ -8,9 +8,10 @@ Partial Public Class dPRTProcess
     Public Function GetAgreementofLockerData(ByVal mFromLockerNo As Integer, ByVal mToLockerNo As Integer, ByVal mFromLockerType As String, ByVal mToLockerType As String) As DataTable
         Dim sql As New Text.StringBuilder
         Dim sIsNull As String = GetIsNullForSQL()
+        Dim sCat As String = If(DBType = DataBaseTypeEnum.Oracle, " || ", " + ")
         Try
             sql.Append(" select LA.Acno,LA.LockerType,LA.LockerNumber,LA.Period,bm.name branchName ")
-            sql.Append(" ,C.Name," & sIsNull & "(C.REsAddress1,'') + ' '  + " & sIsNull & "(C.ResAddress2,'')  + ' '  + " & sIsNull & "(ResAddress3,'')  + ' '  + " & sIsNull & "(ResCity,'')  + ' '  + " & sIsNull & "(ResPin,'') Address, ")
+            sql.Append(" ,C.Name," & sIsNull & "(C.REsAddress1,'')" & sCat & "' '" & sCat & sIsNull & "(C.ResAddress2,'')" & sCat & "' '" & sCat & sIsNull & "(ResAddress3,'')" & sCat & "' '" & sCat & sIsNull & "(ResCity,'')" & sCat & "' '" & sCat & sIsNull & "(ResPin,'') Address, ")
             Select Case DBType
                 Case DataBaseTypeEnum.Oracle
                     ' Only the first active joint holder is returned. Oracle takes one row with
