@@ -22,7 +22,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
 
             ' FieldDescr from CustomerKYCPara overrides the generic description, and that text is
             ' what appears in MissingList.
-            oDt = OpenDataTable("select c.TableCode,C.FieldCode,t.TableName,t.FieldName,isnull(c.FieldDescr,t.FieldDescription) as FieldDescription from CustomerKYCPara c,  TableAndFieldNames  t where c.TableCode=t.TableNumber and c.FieldCode=t.FieldNumber and c.Mandatary=1 and c.CustBaseType=" & pCustBaseType & " order by t.tablenumber,t.FieldNumber", "", True)
+            oDt = OpenDataTable("select c.TableCode,C.FieldCode,t.TableName,t.FieldName," & GetIsNullForSQL() & "(c.FieldDescr,t.FieldDescription) as FieldDescription from CustomerKYCPara c,  TableAndFieldNames  t where c.TableCode=t.TableNumber and c.FieldCode=t.FieldNumber and c.Mandatary=1 and c.CustBaseType=" & pCustBaseType & " order by t.tablenumber,t.FieldNumber", "", True)
 
             ' With no mandatory fields configured, this returns Nothing and leaves blnData as
             ' passed in.
