@@ -328,12 +328,12 @@ Partial Public Class dPRTProcess
 
             If StAcno <> 0 Then
                 If pInterBr = 0 And ATMVoucher <> 1 Then
-                    SqlST = SqlST & " and m.acno between " & StAcno & " and " & EndAcno
+                    SqlST = SqlST & " and m.acno " & IIf(EndAcno = 0, ">= " & StAcno, "between " & StAcno & " and " & EndAcno)
                 Else
                     ' For inter-branch or ATM lists the account filter becomes an account type
                     ' range taken from characters 5 to 7 of each number's text. For example,
                     ' StAcno 1001002000123 gives "002". EndAcno must use the same layout.
-                    SqlST = SqlST & " and m.AcType between " & Mid(StAcno, 5, 3) & " and " & Mid(EndAcno, 5, 3)
+                    SqlST = SqlST & " and m.AcType " & IIf(EndAcno = 0, ">= " & Mid(StAcno, 5, 3), "between " & Mid(StAcno, 5, 3) & " and " & Mid(EndAcno, 5, 3))
                 End If
             End If
 
