@@ -80,12 +80,12 @@ Public Class dPendingCharges
             Dim sSQL As String
             sSQL = " Select Auto , AcNo, amount from PendingCharges where (iscollected is null or iscollected = 0) and AcNo  = " & pAcno & " and ChargesDate <= '" & GetDateStringForSQL(pAsOn) & "' "
             rs = Me.OpenDataTable(sSQL, TableName)
-            ' Returns Nothing both when no rows match and when an error occurs.
+            ' Returns Nothing when no rows match.
             If rs Is Nothing Then Return Nothing
             If rs.Rows.Count <= 0 Then Return Nothing
             Return rs
         Catch ex As Exception
-            Return Nothing
+            Throw LANVOVEXError(ex, "GetListOfPendingChgForAcNo", gModuleName)
         End Try
     End Function
     Public Function GetListOfPendingChgForDate(ByVal pAsOn As Object) As DataTable
