@@ -39,11 +39,13 @@ Public Class dRTGSParameter
         Try
             
             If dt.Rows.Count <> 0 Then
-                ' On Oracle every row in the table gets a new Auto value from SEQ_RTGSPARAMETER,
-                ' not only added rows. On other databases Auto is left as set.
+                ' On Oracle each added row gets a new Auto value from SEQ_RTGSPARAMETER.
+                ' On other databases Auto is left as set.
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     For Each dtRow As DataRow In dt.Rows
-                        dtRow("Auto") = GetNextSequenceValue("SEQ_RTGSPARAMETER")
+                        If dtRow.RowState = DataRowState.Added Then
+                            dtRow("Auto") = GetNextSequenceValue("SEQ_RTGSPARAMETER")
+                        End If
                     Next
                 End If
             End If
