@@ -325,6 +325,13 @@ Public Class ReturnsJobTests
         Next
         Assert.Equal(0, New bInspectionTransaction().GetListForAuthorisation(ac.AcNo).Rows.Count)
         Assert.True(New bInspectionTransaction().GetInspectionStatus(#12/14/2026#, cust))
+
+        ' The questions asked at a branch grade are saved and read back.
+        Dim mapping As New bQuestionMapping With {.BrGrade = 4, .Ques1 = 1, .Ques2 = 2, .opr = 1}
+        Assert.True(mapping.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim mapped As New bQuestionMapping
+        Assert.True(mapped.GetRecord(mapping.Auto))
+        Assert.Equal(2S, mapped.Ques2)
     End Sub
 
     <Fact>
