@@ -311,6 +311,7 @@ Partial Public Class dSTRCashTransfer
                     Loop
 
                     mTmpTrnTable2 = "tmpTurnOverFinal" & Now.Hour & Now.Second
+                    DeleteDummyTable(mTmpTrnTable2)
 
                     ' Summing per acno merges both inserts and all months into one row per
                     ' account.
