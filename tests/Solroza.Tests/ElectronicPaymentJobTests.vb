@@ -27,6 +27,8 @@ Public Class ElectronicPaymentJobTests
         Assert.Equal(CLng(OtherBankHead), active.OtherCustGLAcNo)
         Assert.Equal("J14 RTGS OTHER BANK CUSTOMERS", active.OtherCustGLAcName)
         Assert.True(active.AllowNEFT)
+        ' The outward RTGS entry reads the minimum amount saved here.
+        Assert.Equal(200000L, New bRTGSOutTransactions().GetRTGSMinimumAmount())
 
         BankMaster()
         Dim found As New bRTGSBankMaster
