@@ -127,11 +127,11 @@ Partial Public Class dSTRCashTransfer
                       "   Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) +  '-' +" & _
                        "   Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +" & _
                     "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'" & _
-                    "     when c.ElectroCard <> 'Null' Then 'B'" & _
-                    "     When c.pan <> 'Null' then 'C' end, 'Z')  +" & _
+                    "     when Isnull(c.ElectroCard,'') <> '' Then 'B'" & _
+                    "     When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +" & _
                     "     left (Isnull(case when Isnull(c.PassportNumber,'') <> '' then c.PassportNumber" & _
-                     "     when c.ElectroCard <> 'Null' Then c.ElectroCard" & _
-                     "     When c.pan <> 'Null' then c.pan  end, '')   + space(20),20) +" & _
+                     "     when Isnull(c.ElectroCard,'') <> '' Then c.ElectroCard" & _
+                     "     When Isnull(c.pan,'') <> '' then c.pan  end, '')   + space(20),20) +" & _
                      "    left (isnull('','') + space(20),20) +" & _
                      "      left (isnull('','') + space(20),20) +" & _
                      "      Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +" & _
@@ -188,11 +188,11 @@ Partial Public Class dSTRCashTransfer
                      "   Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) + '-' +" & _
                      "    Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +" & _
                     "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'" & _
-                    "     when c.ElectroCard <> 'Null' Then 'B'" & _
-                    "     When c.pan <> 'Null' then 'C' end, 'Z')  +" & _
+                    "     when Isnull(c.ElectroCard,'') <> '' Then 'B'" & _
+                    "     When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +" & _
                     "     left (Isnull(case when Isnull(c.PassportNumber,'') <> '' then c.PassportNumber" & _
-                     "     when c.ElectroCard <> 'Null' Then c.ElectroCard" & _
-                     "     When c.pan <> 'Null' then c.pan  end, '')   + space(20),20) +" & _
+                     "     when Isnull(c.ElectroCard,'') <> '' Then c.ElectroCard" & _
+                     "     When Isnull(c.pan,'') <> '' then c.pan  end, '')   + space(20),20) +" & _
                      "    left (isnull('','') + space(20),20) +" & _
                      "      left (isnull('','') + space(20),20) +" & _
                      "      Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +" & _
@@ -201,7 +201,7 @@ Partial Public Class dSTRCashTransfer
                      "      left (isnull(O.Descr, '') + space(50),50)" & _
                      "       as  Col1" & _
                      "   From Accounts a left outer join (select acno from  ARFTRN Group by acno ) t on t.acno=a.acno" & _
-                     "   left outer join JointNames j  on t.acno = j.acno  and isnull(j.status,0) <> 9" & _
+                     "   left outer join JointNames j  on a.acno = j.acno  and isnull(j.status,0) <> 9" & _
                      "  left outer join Customer C on j.CustNo = c.code" & _
                      "  left outer join Occupation O on c.Occupation =o.code and o.langid = 'EN-Us'" & _
                      "  left outer join Country co  on c.Country =co.code and co.LangId = 'en-Us'" & _
@@ -249,11 +249,11 @@ Partial Public Class dSTRCashTransfer
 "   Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) + '-' +" & _
 "    Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +" & _
 "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'" & _
-"     when c.ElectroCard <> 'Null' Then 'B'" & _
-"     When c.pan <> 'Null' then 'C' end, 'Z')  +" & _
+"     when Isnull(c.ElectroCard,'') <> '' Then 'B'" & _
+"     When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +" & _
 "     left (Isnull(case when Isnull(c.PassportNumber,'') <> '' then c.PassportNumber" & _
-"     when c.ElectroCard <> 'Null' Then c.ElectroCard" & _
-"     When c.pan <> 'Null' then c.pan  end, '')   + space(20),20) +" & _
+"     when Isnull(c.ElectroCard,'') <> '' Then c.ElectroCard" & _
+"     When Isnull(c.pan,'') <> '' then c.pan  end, '')   + space(20),20) +" & _
 "    left (isnull('','') + space(20),20) +" & _
 "      left (isnull('','') + space(20),20) +" & _
 "      Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +" & _
@@ -302,11 +302,11 @@ Partial Public Class dSTRCashTransfer
 "    Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) + '-' +" & _
 "    Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +" & _
 "    Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'" & _
-"     when c.ElectroCard <> 'Null' Then 'B'" & _
-"     When c.pan <> 'Null' then 'C' end, 'Z')  +" & _
+"     when Isnull(c.ElectroCard,'') <> '' Then 'B'" & _
+"     When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +" & _
 "     left (Isnull(case when Isnull(c.PassportNumber,'') <> '' then c.PassportNumber" & _
-"     when c.ElectroCard <> 'Null' Then c.ElectroCard" & _
-"     When c.pan <> 'Null' then c.pan  end, '')   + space(20),20) +" & _
+"     when Isnull(c.ElectroCard,'') <> '' Then c.ElectroCard" & _
+"     When Isnull(c.pan,'') <> '' then c.pan  end, '')   + space(20),20) +" & _
 "    left (isnull('','') + space(20),20) +" & _
 "      left (isnull('','') + space(20),20) +" & _
 "      Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) +" & _
@@ -315,7 +315,7 @@ Partial Public Class dSTRCashTransfer
 "      left (isnull(O.Descr, '') + space(50),50)" & _
 "       as  Col1" & _
 "    From Accounts a left outer join (select acno from  ARFTRN Group by acno ) t on t.acno=a.acno" & _
-"    left outer join signatories j  on t.acno = j.acno  and isnull(j.status,0) <> 9" & _
+"    left outer join signatories j  on a.acno = j.acno  and isnull(j.status,0) <> 9" & _
 "   ,Customer C" & _
 "    left outer join Occupation O on c.Occupation =o.code and o.langid = 'EN-Us'" & _
 "    left outer join Country co  on c.Country =co.code and co.LangId = 'en-Us'" & _
