@@ -109,7 +109,7 @@ Partial Public Class dCashTransfer
                        + "  select left(isnull('INP','') + space(3),3) +    " _
                        + " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                        + "  Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                       + "  left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                       + "  left (isnull('000001','') + space(6),6)  +  " _
                        + "   left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) + " _
                        + "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) + " _
                        + "   left (isnull('A','') + space(1),1) +  " _
@@ -123,8 +123,8 @@ Partial Public Class dCashTransfer
                        + "    left (isnull(C.Sex,'') + space(1),1) +  " _
                        + "     Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                        + "   Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                       + "   when c.ElectroCard <> 'Null' Then 'B' " _
-                       + "   When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                       + "   when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                       + "   When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                        + "  left (isnull('', '') + space(10),10) + " _
                        + " left (isnull('','') + space(20),20) +  " _
                        + "  left (isnull('','') + space(20),20) +  " _
@@ -163,7 +163,7 @@ Partial Public Class dCashTransfer
                                    & " select Distinct left(isnull('INP','') + space(3),3) +    " _
                                    & " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                                    & " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                                   & " left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                                   & " left (isnull('000001','') + space(6),6)  +  " _
                                    & "  left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) + " _
                                    & "  Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) + " _
                                    & "  left (isnull('A','') + space(1),1) +  " _
@@ -177,8 +177,8 @@ Partial Public Class dCashTransfer
                                    & " left (isnull(C.Sex,'') + space(1),1) +  " _
                                    & " Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                                    & " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                                   & "  when c.ElectroCard <> 'Null' Then 'B' " _
-                                   & "  When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                                   & "  when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                                   & "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                                    & " left (isnull('', '') + space(10),10) +  " _
                                    & " left (isnull('','') + space(20),20) +   " _
                                    & " left (isnull('','') + space(20),20) +  " _
@@ -219,7 +219,7 @@ Partial Public Class dCashTransfer
                     strsql = strsql + "  select Distinct left(isnull('INP','') + space(3),3) +    " _
                                     & " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                                     & " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                                    & " left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                                    & " left (isnull('000001','') + space(6),6)  +  " _
                                     & "  left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) + " _
                                     & "  Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) + " _
                                     & "  left (isnull('B','') + space(1),1) +  " _
@@ -233,8 +233,8 @@ Partial Public Class dCashTransfer
                                     & " left (isnull(C.Sex,'') + space(1),1) +  " _
                                     & " Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                                     & " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                                    & "  when c.ElectroCard <> 'Null' Then 'B' " _
-                                    & "  When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                                    & "  when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                                    & "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                                     & " left (isnull('', '') + space(10),10) +  " _
                                     & " left (isnull('','') + space(20),20) +   " _
                                     & " left (isnull('','') + space(20),20) +  " _
@@ -269,7 +269,7 @@ Partial Public Class dCashTransfer
                     strsql = strsql + "  select Distinct left(isnull('INP','') + space(3),3) +    " _
                                     & " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                                     & " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                                    & " left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                                    & " left (isnull('000001','') + space(6),6)  +  " _
                                     & "  left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) + " _
                                     & "  Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) + " _
                                     & "  left (isnull('B','') + space(1),1) +  " _
@@ -283,8 +283,8 @@ Partial Public Class dCashTransfer
                                     & " left (isnull(C.Sex,'') + space(1),1) +  " _
                                     & " Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                                     & " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                                    & "  when c.ElectroCard <> 'Null' Then 'B' " _
-                                    & "  When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                                    & "  when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                                    & "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                                     & " left (isnull('', '') + space(10),10) +  " _
                                     & " left (isnull('','') + space(20),20) +   " _
                                     & " left (isnull('','') + space(20),20) +  " _
@@ -325,7 +325,7 @@ Partial Public Class dCashTransfer
                     & " select Distinct left(isnull('INP','') + space(3),3) +    " _
                    & " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                    & " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                   & " left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                   & " left (isnull('000001','') + space(6),6)  +  " _
                    & "  left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(7),7) + " _
                    & "  Right('00000000000000000000' + rtrim(ltrim(convert(char(20),t.acno))),20) + " _
                    & "  left (isnull('D','') + space(1),1) +  " _
@@ -339,8 +339,8 @@ Partial Public Class dCashTransfer
                    & " left (isnull(C.Sex,'') + space(1),1) +  " _
                    & " Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                    & " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                   & "  when c.ElectroCard <> 'Null' Then 'B' " _
-                   & "  When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                   & "  when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                   & "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                    & " left (isnull('', '') + space(10),10) +  " _
                    & " left (isnull('','') + space(20),20) +   " _
                    & " left (isnull('','') + space(20),20) +  " _
@@ -373,7 +373,7 @@ Partial Public Class dCashTransfer
                    & " select Distinct left(isnull('INP','') + space(3),3) +    " _
                    & " Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) + " _
                    & " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " _
-                   & " left (isnull(STR('000001', 6),'') + space(6),6)  +  " _
+                   & " left (isnull('000001','') + space(6),6)  +  " _
                    & "  left((select isnull(BsrCode,'') from Branchmaster where code = c.branchcode) + space(7),7) + " _
                    & "  Right('00000000000000000000' + rtrim(ltrim(convert(char(20),j.acno))),20) + " _
                    & "  left (isnull('E','') + space(1),1) +  " _
@@ -387,8 +387,8 @@ Partial Public Class dCashTransfer
                    & " left (isnull(C.Sex,'') + space(1),1) +  " _
                    & " Right('00' + rtrim(ltrim(convert(char(2),IsNull(co.shortcode,'')))),2) + " _
                    & " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A' " _
-                   & "  when c.ElectroCard <> 'Null' Then 'B' " _
-                   & "  When c.pan <> 'Null' then 'C' end, 'Z')  + " _
+                   & "  when Isnull(c.ElectroCard,'') <> '' Then 'B' " _
+                   & "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  + " _
                    & " left (isnull('', '') + space(10),10) +  " _
                    & " left (isnull('','') + space(20),20) +   " _
                    & " left (isnull('','') + space(20),20) +  " _
