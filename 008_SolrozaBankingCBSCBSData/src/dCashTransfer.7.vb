@@ -110,7 +110,7 @@ Partial Public Class dCashTransfer
                      "  select  Distinct IDENTITY(int, 1,1) AS Auto, z.* into  " & TempTable & _
                      " from ( " & _
                      "  select left(isnull('INP','') + space(3),3) +     Right('00' + rtrim(ltrim(convert(char(2),'" & vMonth & "'))),2) +    Right('0000' + rtrim(ltrim(convert(char(4),'" & vYear & "'))),4) + " & _
-                     "   left (isnull(STR('000001', 6),'') + space(6),6) + " & _
+                     "   left (isnull('000001','') + space(6),6) + " & _
                      "   left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) + " & _
                      "  Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +   " & _
                      " left (isnull(C.Name,'') + space(80),80)  +     " & _
@@ -140,8 +140,8 @@ Partial Public Class dCashTransfer
                      "  '-' +  " & _
                      " Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +   " & _
                      " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'    " & _
-                     "  when c.ElectroCard <> 'Null' Then 'B'    " & _
-                     "  When c.pan <> 'Null' then 'C' end, 'Z')  +    " & _
+                     "  when Isnull(c.ElectroCard,'') <> '' Then 'B'    " & _
+                     "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +    " & _
                      " left (isnull('', '') + space(20),20) +   " & _
                      " left (isnull('','') + space(20),20) +     " & _
                      " left (isnull('','') + space(20),20) +     " & _
@@ -169,7 +169,7 @@ Partial Public Class dCashTransfer
                 ' account's own customer (c.code = a.customernumber).
                 mQry = mQry & " union all  " & _
                      " select Distinct left(isnull('INP','') + space(3),3) +     Right('00' + rtrim(ltrim(convert(char(2),'" & vMonth & "'))),2) +    Right('0000' + rtrim(ltrim(convert(char(4),'" & vYear & "'))),4) + " & _
-                     "   left (isnull(STR('000001', 6),'') + space(6),6) + " & _
+                     "   left (isnull('000001','') + space(6),6) + " & _
                      "   left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) + " & _
                      "  Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +   " & _
                      " left (isnull(j.Name,'') + space(80),80)  +     " & _
@@ -198,8 +198,8 @@ Partial Public Class dCashTransfer
                      " Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) + '-' +   " & _
                      " Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +   " & _
                      " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'    " & _
-                     "  when c.ElectroCard <> 'Null' Then 'B'    " & _
-                     "  When c.pan <> 'Null' then 'C' end, 'Z')  +    " & _
+                     "  when Isnull(c.ElectroCard,'') <> '' Then 'B'    " & _
+                     "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +    " & _
                      " left (isnull('', '') + space(20),20) +   " & _
                      " left (isnull('','') + space(20),20) +     " & _
                      " left (isnull('','') + space(20),20) +     " & _
@@ -220,7 +220,7 @@ Partial Public Class dCashTransfer
                      "  and a.acno=j.acno and IsNull(a.Status,0) <> 9  and IsNull(a.Authorised,0)  = 0   " & _
                      " union all  " & _
                      " select Distinct left(isnull('INP','') + space(3),3) +     Right('00' + rtrim(ltrim(convert(char(2),'" & vMonth & "'))),2) +    Right('0000' + rtrim(ltrim(convert(char(4),'" & vYear & "'))),4) + " & _
-                     "   left (isnull(STR('000001', 6),'') + space(6),6) + " & _
+                     "   left (isnull('000001','') + space(6),6) + " & _
                      "   left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) + " & _
                      "  Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +   " & _
                      " left (isnull(J.Name,'') + space(80),80)  +     " & _
@@ -249,8 +249,8 @@ Partial Public Class dCashTransfer
                      " Right('00' + rtrim(ltrim(convert(char(2),month(IsNull(c.BirthDate,''))))),2) + '-' +    " & _
                      " Right('00' + rtrim(ltrim(convert(char(2),day(Isnull(c.BirthDate,''))))),2) +   " & _
                      " Isnull(case when Isnull(c.PassportNumber,'') <> '' then 'A'    " & _
-                     "  when c.ElectroCard <> 'Null' Then 'B'    " & _
-                     "  When c.pan <> 'Null' then 'C' end, 'Z')  +    " & _
+                     "  when Isnull(c.ElectroCard,'') <> '' Then 'B'    " & _
+                     "  When Isnull(c.pan,'') <> '' then 'C' end, 'Z')  +    " & _
                      " left (isnull('', '') + space(20),20) +   " & _
                      " left (isnull('','') + space(20),20) +     " & _
                      " left (isnull('','') + space(20),20) +     " & _
