@@ -53,7 +53,7 @@ Partial Public Class dSTRCashTransfer
                 ' 404-453.
                 sSQL = " select  IDENTITY(int, 1,1) AS Auto, left(isnull('BRC','') + space(3),3) +  " & _
               " Right('00' + rtrim(ltrim(convert(char(2),'" & sMonth & "'))),2) +  Right('0000' + rtrim(ltrim(convert(char(4),'" & sYear & "'))),4) + " & _
-              " left(isnull(STR('000001', 6),'') + space(6),6) +  " & _
+              " left(isnull('000001','') + space(6),6) +  " & _
               " left(isnull(b.Name,'') + space(80),80) +   " & _
                 " left(isnull(b.BSRCode,'') + space(7),7) +   " & _
               " left(isnull('xxxxxxxxxx','') + space(10),10) + " & _
@@ -290,7 +290,7 @@ Partial Public Class dSTRCashTransfer
                 ' turnovers at 134, 154, 174 and 194.
                 sSQL = " select Distinct IDENTITY(int, 1,1) AS Auto, left(isnull('RAC','') + space(3),3) +  " & _
 "Right('00' + rtrim(ltrim(convert(char(2),'" & sMonth & "'))),2) +  Right('0000' + rtrim(ltrim(convert(char(4),'" & sYear & "'))),4) + " & _
-"left(isnull(STR('000001', 6),'') + space(6),6) +  " & _
+"left(isnull('000001','') + space(6),6) +  " & _
  "left(isnull(b.BSRCode,'') + space(7),7) + " & _
  "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) + " & _
  "left(isnull(a.Name,'') + space(80),80) + " & _
