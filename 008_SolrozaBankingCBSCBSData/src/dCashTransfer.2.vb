@@ -38,7 +38,7 @@ Partial Public Class dCashTransfer
             Else
                 ' Same 453-character layout built with LEFT/RIGHT padding; ISNULL turns missing
                 ' text into blanks of full width.
-                strSQL = " select  IDENTITY(int, 1,1) AS Auto, left(isnull('BRC','') + space(3),3) + " & "  Right('00' + rtrim(ltrim(convert(char(2),'" & CMon & "'))),2) +  Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " & "left(isnull(STR('000001', 6),'') + space(6),6) +   left(isnull(b.Name,'') + space(80),80) +   left(isnull(b.BSRCode,'') + space(7),7) +    left(isnull('xxxxxxxxxx','') + space(10),10) + " & "  left(isnull(b.address1,'') + space(45),45) +    left(isnull(b.address2,'') + space(45),45) +    left(isnull(b.address3,'') + space(45),45) +    left(isnull(b.city,'') + space(45),45) +    left(isnull(b.state,'') + space(45),45) + " & "   Right('000000' + rtrim(ltrim(convert(char(6),isnull(b.Pin,'')))),6) +  left(isnull(b.Phone1,'') + space(30),30) + " & "   left(isnull(b.Fax,'') + space(30),30) + " & "   left(isnull(b.Email,'') + space(50),50)  as Col1 " & " Into " & TempTable & "  from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
+                strSQL = " select  IDENTITY(int, 1,1) AS Auto, left(isnull('BRC','') + space(3),3) + " & "  Right('00' + rtrim(ltrim(convert(char(2),'" & CMon & "'))),2) +  Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " & "left(isnull('000001','') + space(6),6) +   left(isnull(b.Name,'') + space(80),80) +   left(isnull(b.BSRCode,'') + space(7),7) +    left(isnull('xxxxxxxxxx','') + space(10),10) + " & "  left(isnull(b.address1,'') + space(45),45) +    left(isnull(b.address2,'') + space(45),45) +    left(isnull(b.address3,'') + space(45),45) +    left(isnull(b.city,'') + space(45),45) +    left(isnull(b.state,'') + space(45),45) + " & "   Right('000000' + rtrim(ltrim(convert(char(6),isnull(b.Pin,'')))),6) +  left(isnull(b.Phone1,'') + space(30),30) + " & "   left(isnull(b.Fax,'') + space(30),30) + " & "   left(isnull(b.Email,'') + space(50),50)  as Col1 " & " Into " & TempTable & "  from BranchMaster B  " & "Where  Code between " & pFBr & " and " & pTBr & ""
             End If
             ExecuteQuery(strSQL, True, 180)
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -246,7 +246,7 @@ Partial Public Class dCashTransfer
                                    "left(isnull('RAC','') + space(3),3) +   " &
                                    "Right('00' + rtrim(ltrim(convert(char(2),'" & CMon & "'))),2) +  " &
                                    "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
-                                   "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
+                                   "left(isnull('000001','') + space(6),6) +   " &
                                    "left(isnull(b.BSRCode,'') + space(7),7) +    " &
                                    "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                    "left(isnull(a.Name,'') + space(80),80) +   " &
@@ -275,7 +275,7 @@ Partial Public Class dCashTransfer
                                "left(isnull('RAC','') + space(3),3) +   " &
                                "Right('00' + rtrim(ltrim(convert(char(2),'" & CMon & "'))),2) +  " &
                                "Right('0000' + rtrim(ltrim(convert(char(4),'" & CYer & "'))),4) +  " &
-                               "left(isnull(STR('000001', 6),'') + space(6),6) +   " &
+                               "left(isnull('000001','') + space(6),6) +   " &
                                "left(isnull(b.BSRCode,'') + space(7),7) +    " &
                                "Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " &
                                "left(isnull(a.Name,'') + space(80),80) +   " &
