@@ -95,7 +95,7 @@ Partial Public Class dCashTransfer
                 " left(isnull('LPE','') + space(3),3)   " &
                   " +  Right('00' + rtrim(ltrim(convert(char(2),'" & ctlMonth & "'))),2) + " &
                   " Right('0000' + rtrim(ltrim(convert(char(4),'" & ctlYear & "'))),4)" &
-                " +  left(isnull(STR('000001', 6),'') + space(6),6) " &
+                " +  left(isnull('000001','') + space(6),6) " &
                     " +    " &
                     " left (isnull(b.BsrCode,'') + space(7),7) +   " &
                     " Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20)" &
@@ -144,7 +144,7 @@ Partial Public Class dCashTransfer
                     " left(isnull('LPE','') + space(3),3)   " &
                   " +  Right('00' + rtrim(ltrim(convert(char(2),'" & ctlMonth & "'))),2) + " &
                   " Right('0000' + rtrim(ltrim(convert(char(4),'" & ctlYear & "'))),4)" &
-                    " +  left(isnull(STR('000001', 6),'') + space(6),6) " &
+                    " +  left(isnull('000001','') + space(6),6) " &
                         " +    " &
                         " left (isnull(b.BsrCode,'') + space(7),7) +   " &
                         " Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20)" &
