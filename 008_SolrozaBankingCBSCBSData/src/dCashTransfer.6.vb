@@ -65,7 +65,7 @@ Partial Public Class dCashTransfer
                     "left(isnull('BRC','') + space(3),3) +  " & _
                     " Right('00' + rtrim(ltrim(convert(char(2),'" & pMonth & "'))),2) + " & _
                     " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " & _
-                    " left(isnull(STR('000001', 6),'') + space(6),6) +  " & _
+                    " left(isnull('000001','') + space(6),6) +  " & _
                     " 'S' + left(isnull(b.BSRCode,'') + space(20),20) +   " & _
                     " left(isnull(b.Name,'') + space(80),80) +  " & _
                     " left(isnull(b.address1,'')  + space(1) + " & _
@@ -294,7 +294,7 @@ Partial Public Class dCashTransfer
                        " left(isnull('RAC','') + space(3),3) +  " & _
                        " Right('00' + rtrim(ltrim(convert(char(2),'" & pMonth & "'))),2) + " & _
                        " Right('0000' + rtrim(ltrim(convert(char(4),'" & pYear & "'))),4) + " & _
-                       " left(isnull(STR('000001', 6),'') + space(6),6) +  " & _
+                       " left(isnull('000001','') + space(6),6) +  " & _
                        " left(isnull(b.BSRCode,'') + space(20),20) +  " & _
                        "  right(space(20) + rtrim(ltrim(convert(char(20),a.Acno))),20) + " & _
                        " isnull(case  when  a.baseType = 2  then 'BS' When  a.baseType = 3  then 'BC' When a.baseType = 4  then 'BR' end  ,'ZZ')  + " & _
