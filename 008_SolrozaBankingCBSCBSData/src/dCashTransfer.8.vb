@@ -96,7 +96,7 @@ Partial Public Class dCashTransfer
                 & "left(isnull('LPE','') + space(3),3)    + " _
                 & " Right('00' + rtrim(ltrim(convert(char(2),'" & Month & "'))),2) + " _
                 & " Right('0000' + rtrim(ltrim(convert(char(4),'" & Year & "'))),4) + " _
-                & " left(isnull(STR('000001', 6),'') + space(6),6)  +    " _
+                & " left(isnull('000001','') + space(6),6)  +    " _
                 & " left (isnull(b.BsrCode,'') + space(20),20) +    " _
                 & "Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) + " _
                 & " left(isnull(c.Name,'') + space(80),80) +     " _
