@@ -272,6 +272,7 @@ Partial Public Class dSTRCashTransfer
                         FYDate = FYDate.AddMonths(1)
                     End While
                     TempTable1 = "tmpTurnOverFinal" & Now.Hour & Now.Second
+                    DeleteDummyTable(TempTable1)
                     ' One account can get up to two rows per month, so this sums them into one row
                     ' per account for the whole period.
                     sSQL = "select  AcNo,CrTurnOver =  sum(CrTurnOver), " & _
