@@ -223,6 +223,7 @@ Partial Public Class dCashTransfer
                     End While
 
                     TTable1 = "tmpTurnOverFinal" & Now.Hour & Now.Second    '' Dummy table 2
+                    DeleteDummyTable(TTable1)
 
 
                     ' The staging table holds several rows per account, one per month and query;
