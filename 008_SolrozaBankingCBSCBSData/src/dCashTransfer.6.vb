@@ -278,6 +278,7 @@ Partial Public Class dCashTransfer
                         dtpFinYear = dtpFinYear.AddMonths(1)
                     Loop
                     tmpTableTrnFinal = "tmpTurnOverFinal" & Now.Hour & Now.Second
+                    DeleteDummyTable(tmpTableTrnFinal)
                     ' Folds the per-month rows, up to two per account per month, into one yearly
                     ' row per account.
                     pSQL = "select  AcNo,CrTurnOver =  sum(CrTurnOver), DrTurnOver = sum(DrTurnOver), CrCashTurnOver =  sum(CrCashTurnOver), DrCashTurnOver =  sum(DrCashTurnOver) into  " & tmpTableTrnFinal & " from  " & tmpTableTrn & " group by acno  "
