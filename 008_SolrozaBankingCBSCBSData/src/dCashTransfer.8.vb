@@ -252,7 +252,7 @@ Partial Public Class dCashTransfer
                         & " substring(col1,875,30) as csvUIN ,  " _
                         & " substring(col1,905,1) as csvTypeOfConst,  " _
                         & " substring(col1,906,20) as csvRegNo,  " _
-                        & " substring(col1,926,8) as csvRegdate,  " _
+                        & " substring(col1,926,10) as csvRegdate,  " _
                         & " substring(col1,936,20) as csvRegPlace,  " _
                         & " substring(col1,956,2) as csvRegCountry,  " _
                         & " substring(col1,958,50) as csvOccupation " _
@@ -288,7 +288,7 @@ Partial Public Class dCashTransfer
                         & " substring(col1,875,30) as csvUIN ,  " _
                         & " substring(col1,905,1) as csvTypeOfConst,  " _
                         & " substring(col1,906,20) as csvRegNo,  " _
-                        & " substring(col1,926,8) as csvRegdate,  " _
+                        & " substring(col1,926,10) as csvRegdate,  " _
                         & " substring(col1,936,20) as csvRegPlace,  " _
                         & " substring(col1,956,2) as csvRegCountry,  " _
                         & " substring(col1,958,50) as csvOccupation " _
