@@ -120,13 +120,14 @@ Partial Public Class dGLStatisticRep
             If Dt.Rows.Count > 0 Then
                 With Dt
                     'Fetching Report Title & Sub Title
-                    strRTitle = (DecodeFormat(.Rows(0)("Title").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRDescr = (DecodeFormat(.Rows(0)("Descr").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRepHd = (DecodeFormat(.Rows(0)("REPHEADER").Value & "", RepDate, mBankNm, mBranchnm))
-                    strRepFtr = (DecodeFormat(.Rows(0)("REPFOOTER").Value & "", RepDate, mBankNm, mBranchnm))
+                    strRTitle = (DecodeFormat(.Rows(0)("Title") & "", RepDate, mBankNm, mBranchnm))
+                    strRDescr = (DecodeFormat(.Rows(0)("Descr") & "", RepDate, mBankNm, mBranchnm))
+                    strRepHd = (DecodeFormat(.Rows(0)("REPHEADER") & "", RepDate, mBankNm, mBranchnm))
+                    strRepFtr = (DecodeFormat(.Rows(0)("REPFOOTER") & "", RepDate, mBankNm, mBranchnm))
                 End With
             End If
             Dt = Nothing
+            Return True
         Catch ex As Exception
             Return False
         End Try
@@ -173,7 +174,7 @@ Partial Public Class dGLStatisticRep
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
 
                     ElseIf UCase(Mid(strField, 2)) = "REPMONTH" Then
-                        strTemp = Format(mRepDate, "MMMM")
+                        strTemp = Format(CDate(mRepDate), "MMMM")
                         strDescTemp = Left(strDescTemp, j - 1) & strTemp & Mid(strDescTemp, i + Len(Trim(CStr(intNum))) + 1)
                     ElseIf UCase(Mid(strField, 2)) = "REPYEAR" Then
                         strTemp = Format(CDate(mRepDate), "yyyy")

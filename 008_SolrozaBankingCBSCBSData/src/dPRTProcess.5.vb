@@ -262,13 +262,14 @@ Partial Public Class dPRTProcess
 
                 SqlST = SqlST & "  m.auto in ( " & pList & ") and "
 
-                ' In update mode the select built so far, including joins and the voucher type
-                ' filter, is thrown away and replaced by an UPDATE on sTable alone. Conditions
+                ' In update mode the select built so far, including joins, is thrown away and
+                ' replaced by an UPDATE on sTable alone, with the voucher type filter re-added. Conditions
                 ' added after this point that use a., t. or other aliases must stay off when
                 ' UpdateFlg is set, as the a.status and BaseType filters below already do.
                 If UpdateFlg Then
                     SqlST = " Update " & sTable & "  set m.PrintVoucher = 1 where  m.authorised=1 and " & _
                             " auto in ( " & pList & ") and "
+                    If pPO_DD_All = 1 Or pPO_DD_All = 2 Then SqlST = SqlST & " m.vouchertype = " & IIf(pPO_DD_All = 1, 3, 2) & " and "
                 End If
 
             Else
@@ -278,6 +279,7 @@ Partial Public Class dPRTProcess
                     SqlST = " Update " & sTable & "  set m.PrintVoucher = 1 where " & _
                             " m.authorised=1 and auto between " & sRecno & " and " & _
                         Erecno & "  and "
+                    If pPO_DD_All = 1 Or pPO_DD_All = 2 Then SqlST = SqlST & " m.vouchertype = " & IIf(pPO_DD_All = 1, 3, 2) & " and "
                 End If
 
             End If
@@ -326,12 +328,12 @@ Partial Public Class dPRTProcess
 
             If StAcno <> 0 Then
                 If pInterBr = 0 And ATMVoucher <> 1 Then
-                    SqlST = SqlST & " and m.acno between " & StAcno & " and " & EndAcno
+                    SqlST = SqlST & " and m.acno " & IIf(EndAcno = 0, ">= " & StAcno, "between " & StAcno & " and " & EndAcno)
                 Else
                     ' For inter-branch or ATM lists the account filter becomes an account type
                     ' range taken from characters 5 to 7 of each number's text. For example,
                     ' StAcno 1001002000123 gives "002". EndAcno must use the same layout.
-                    SqlST = SqlST & " and m.AcType between " & Mid(StAcno, 5, 3) & " and " & Mid(EndAcno, 5, 3)
+                    SqlST = SqlST & " and m.AcType " & IIf(EndAcno = 0, ">= " & Mid(StAcno, 5, 3), "between " & Mid(StAcno, 5, 3) & " and " & Mid(EndAcno, 5, 3))
                 End If
             End If
 
