@@ -45,12 +45,7 @@ Public Class dIWChqDetails
                 If dr.RowState = DataRowState.Added Then
                     ' BranchCode and TrnDate must already be set on an added row before saving.
                     sKey = CInt(dr("BranchCode")) & "|" & CDate(dr("TrnDate")).ToString(SQLDATEFORMAT(False))
-                    If nextAutos.ContainsKey(sKey) Then
-                        nextAutos(sKey) = nextAutos(sKey) + 1
-                    Else
-                        nextAutos(sKey) = GetNextAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate")))
-                    End If
-                    dr("auto") = nextAutos(sKey)
+                    dr("auto") = NextNumberInSave(nextAutos, sKey, Function() GetNextAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate"))))
                 End If
             Next
 

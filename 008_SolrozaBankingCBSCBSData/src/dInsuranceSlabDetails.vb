@@ -51,7 +51,7 @@ Public Class dInsuranceSlabDetails
     End Function
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
-            Dim nextSerials As New System.Collections.Generic.Dictionary(Of String, Short)
+            Dim nextSerials As New System.Collections.Generic.Dictionary(Of String, Integer)
             For Each r As DataRow In rs.Rows
                 If r.RowState = DataRowState.Added Then
                     ' Null key columns are read as 0, so such rows are numbered within the
@@ -61,14 +61,7 @@ Public Class dInsuranceSlabDetails
                     Dim nSecurityCode As Short = IIf(IsDBNull(r("SecurityCode")), 0, r("SecurityCode"))
                     Dim nSecuritySrNo As Short = IIf(IsDBNull(r("SecuritySrNo")), 0, r("SecuritySrNo"))
                     Dim sKey As String = nAcno & "|" & nLimitNumber & "|" & nSecurityCode & "|" & nSecuritySrNo
-                    Dim nSerial As Short
-                    If nextSerials.ContainsKey(sKey) Then
-                        nSerial = nextSerials(sKey)
-                    Else
-                        nSerial = GetNextSerialNo(nAcno, nLimitNumber, nSecurityCode, nSecuritySrNo)
-                    End If
-                    r("SerialNo") = nSerial
-                    nextSerials(sKey) = CShort(nSerial + 1)
+                    r("SerialNo") = NextNumberInSave(nextSerials, sKey, Function() GetNextSerialNo(nAcno, nLimitNumber, nSecurityCode, nSecuritySrNo))
                 End If
             Next
             Return UpdateDataTable(rs)

@@ -103,6 +103,7 @@ Public Class dInsuranceSlabDtl
         Dim dblAcNo As Double
         Dim intLimitNo As Short
         Dim intSecuritySrNo As Short
+        Dim lastNo As New System.Collections.Generic.Dictionary(Of String, Integer)
 
         Try
 
@@ -117,9 +118,10 @@ Public Class dInsuranceSlabDtl
                         dblAcNo = CDbl(rs.Rows(CInt(i)).Item("AcNo"))
                         intLimitNo = CShort(rs.Rows(CInt(i)).Item("LimitNo"))
                         intSecuritySrNo = CShort(rs.Rows(CInt(i)).Item("SecuritySrNo"))
-                        rs.Rows(CInt(i)).Item("SerialNo") = NextUnsavedSrNo(rs, CInt(i), "AcNo", "LimitNo", GetNextSrNo(dblAcNo, intLimitNo, intSecuritySrNo, False))
+                        rs.Rows(CInt(i)).Item("SerialNo") = NextNumberInSave(lastNo, dblAcNo & "|" & intLimitNo & "|" & intSecuritySrNo, Function() GetNextSrNo(dblAcNo, intLimitNo, intSecuritySrNo, False))
                     Else
-                        rs.Rows(CInt(i)).Item("SerialNo") = NextUnsavedSrNo(rs, CInt(i), "CustNo", "SecurityCode", GetNextSrNo(CDbl(rs.Rows(CInt(i)).Item("CustNo")), CShort(rs.Rows(CInt(i)).Item("SecurityCode")), CShort(rs.Rows(CInt(i)).Item("SecuritySrNo")), True))
+                        Dim r As DataRow = rs.Rows(CInt(i))
+                        r.Item("SerialNo") = NextNumberInSave(lastNo, r.Item("CustNo") & "|" & r.Item("SecurityCode") & "|" & r.Item("SecuritySrNo"), Function() GetNextSrNo(CDbl(r.Item("CustNo")), CShort(r.Item("SecurityCode")), CShort(r.Item("SecuritySrNo")), True))
                     End If
                 End If
             Next
@@ -162,17 +164,6 @@ Public Class dInsuranceSlabDtl
         Finally
             rs = Nothing
         End Try
-    End Function
-
-    Private Function NextUnsavedSrNo(ByVal rs As DataTable, ByVal upTo As Integer, ByVal col1 As String, ByVal col2 As String, ByVal srNo As Short) As Short
-        Dim j As Integer
-        Dim r As DataRow = rs.Rows(upTo)
-        For j = 0 To upTo - 1
-            With rs.Rows(j)
-                If .RowState = DataRowState.Added AndAlso CDbl(.Item(col1)) = CDbl(r.Item(col1)) AndAlso CShort(.Item(col2)) = CShort(r.Item(col2)) AndAlso CShort(.Item("SecuritySrNo")) = CShort(r.Item("SecuritySrNo")) AndAlso CShort(.Item("SerialNo")) >= srNo Then srNo = CShort(.Item("SerialNo")) + 1S
-            End With
-        Next
-        Return srNo
     End Function
 
     Public Sub New()

@@ -62,9 +62,8 @@ Public Class dLien
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim AutoNo As Long
         Dim row As DataRow
-        Dim RefNos As New System.Collections.Generic.Dictionary(Of Double, Short)
+        Dim RefNos As New System.Collections.Generic.Dictionary(Of Double, Integer)
         Dim AcKey As Double
-        Dim RefNo As Short
         Try
             ' GetNextAutoNo is read once and then incremented in memory for each added row. For
             ' example, with a next value of 120 and three added rows, Auto becomes 120, 121 and
@@ -76,13 +75,7 @@ Public Class dLien
                     ' The reference number is taken per account from rows already stored in Lien,
                     ' then incremented in memory for further added rows of the same account.
                     AcKey = CDbl(row.Item("AcNo"))
-                    If RefNos.TryGetValue(AcKey, RefNo) Then
-                        RefNo = RefNo + 1
-                    Else
-                        RefNo = GetNextRefNo(AcKey)
-                    End If
-                    RefNos(AcKey) = RefNo
-                    row.Item("ReferanceNumber") = RefNo	'Column Already Added
+                    row.Item("ReferanceNumber") = NextNumberInSave(RefNos, AcKey, Function() GetNextRefNo(AcKey))	'Column Already Added
                     AutoNo = AutoNo + 1
                 End If
             Next

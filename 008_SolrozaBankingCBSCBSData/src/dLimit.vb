@@ -92,19 +92,13 @@ Public Class dLimit
        Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
            Try
                Dim row As DataRow
-               Dim lastNo As New Dictionary(Of Double, Short)
-               Dim iNo As Short
+               Dim lastNo As New Dictionary(Of Double, Integer)
                For Each row In rs.Rows
                    If row.RowState = DataRowState.Added Then
                        ' Only added rows are numbered; existing rows keep their LimitNumber. The
                        ' number comes from rows already saved for the account and from rows
                        ' numbered earlier in this call.
-                       iNo = GetNextLimitNo(row.Item("AcNo"))
-                       If lastNo.ContainsKey(CDbl(row.Item("AcNo"))) AndAlso lastNo(CDbl(row.Item("AcNo"))) >= iNo Then
-                           iNo = CShort(lastNo(CDbl(row.Item("AcNo"))) + 1)
-                       End If
-                       lastNo(CDbl(row.Item("AcNo"))) = iNo
-                       row.Item("LimitNumber") = iNo
+                       row.Item("LimitNumber") = NextNumberInSave(lastNo, CDbl(row.Item("AcNo")), Function() GetNextLimitNo(row.Item("AcNo")))
                    End If
                Next
                Return UpdateDataTable(rs, True)

@@ -46,18 +46,12 @@ Public Class dLimitAccount
 		' Date Created  :   11/07/07
 		' ***********************************************************************************************
 		Try
-			Dim lastNo As New Dictionary(Of Double, Short)
-			Dim iNo As Short
+			Dim lastNo As New Dictionary(Of Double, Integer)
 
 			' Each number is read from saved rows and from rows numbered earlier in this call.
 			For Each objRow As DataRow In rs.Rows
 				If objRow.RowState = DataRowState.Added Then
-					iNo = GetNextLimitNo(objRow.Item("AcNo"))
-					If lastNo.ContainsKey(CDbl(objRow.Item("AcNo"))) AndAlso lastNo(CDbl(objRow.Item("AcNo"))) >= iNo Then
-						iNo = CShort(lastNo(CDbl(objRow.Item("AcNo"))) + 1)
-					End If
-					lastNo(CDbl(objRow.Item("AcNo"))) = iNo
-					objRow.Item("LimitNumber") = iNo
+					objRow.Item("LimitNumber") = NextNumberInSave(lastNo, CDbl(objRow.Item("AcNo")), Function() GetNextLimitNo(objRow.Item("AcNo")))
 				End If
 			Next
 			Return UpdateDataTable(rs, True)

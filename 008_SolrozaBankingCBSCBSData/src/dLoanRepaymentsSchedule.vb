@@ -37,14 +37,9 @@ Public Class dLoanRepaymentsSchedule
         Try
             For Each rw In rs.Rows
                 If rw.RowState = DataRowState.Added Then
-                    ' Only Added rows are numbered, from the stored maximum for their account plus
-                    ' one. Existing rows keep their serial.
-                    If mNextSerial.ContainsKey(CDbl(rw("AcNo"))) Then
-                        mNextSerial(CDbl(rw("AcNo"))) += 1
-                    Else
-                        mNextSerial(CDbl(rw("AcNo"))) = GetNextSerialNo(rw("AcNo"))
-                    End If
-                    rw("SerialNo") = mNextSerial(CDbl(rw("AcNo")))
+                    ' Only Added rows are numbered, the first of an account from its stored maximum
+                    ' plus one and the next ones counting up. Existing rows keep their serial.
+                    rw("SerialNo") = NextNumberInSave(mNextSerial, CDbl(rw("AcNo")), Function() GetNextSerialNo(rw("AcNo")))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)

@@ -66,14 +66,7 @@ Public Class dLotMaster
 				' Modified rows keep their existing Auto.
 				If r.RowState = DataRowState.Added Then
 					Dim k As String = CStr(r("BranchCode")) & "|" & GetDateStringForSQL(CDate(r("LotDate")), False) & "|" & CStr(r("ClgType"))
-					Dim n As Integer
-					If lastNo.TryGetValue(k, n) Then
-						n = n + 1
-					Else
-						n = GetNextLotNo(CInt(r("BranchCode")), r("LotDate"), CShort(r("ClgType")))
-					End If
-					lastNo(k) = n
-					r("auto") = n
+					r("auto") = NextNumberInSave(lastNo, k, Function() GetNextLotNo(CInt(r("BranchCode")), r("LotDate"), CShort(r("ClgType"))))
 				End If
 			Next r
 

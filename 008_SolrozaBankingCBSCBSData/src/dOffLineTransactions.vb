@@ -40,14 +40,7 @@ Public Class dOffLineTransactions
                     ' Auto is numbered per branch and transaction date, so it is filled in before
                     ' UpdateDataTable to save the added row with its key.
                     Dim autoKey As String = BranchCode & "|" & GetDateStringForSQL(trndate, False)
-                    Dim newAuto As Integer
-                    If nextAuto.ContainsKey(autoKey) Then
-                        newAuto = nextAuto(autoKey) + 1
-                    Else
-                        newAuto = GetNextOffLineAuto(BranchCode, trndate)
-                    End If
-                    nextAuto(autoKey) = newAuto
-                    row("Auto") = newAuto
+                    row("Auto") = NextNumberInSave(nextAuto, autoKey, Function() GetNextOffLineAuto(BranchCode, trndate))
                 End If
             Next
             Return UpdateDataTable(rs, True)

@@ -35,12 +35,7 @@ Public Class dPowerOfAttorney
                 ' before UpdateDataTable writes anything; further new rows of that branch count up from it.
                 If row.RowState = DataRowState.Added Then
                     Dim branch As Integer = CInt(row("BranchCode"))
-                    If lastAuto.ContainsKey(branch) Then
-                        lastAuto(branch) = lastAuto(branch) + 1
-                    Else
-                        lastAuto(branch) = GetNextPowerOFAttAuto(branch)
-                    End If
-                    row("Auto") = lastAuto(branch)
+                    row("Auto") = NextNumberInSave(lastAuto, branch, Function() GetNextPowerOFAttAuto(branch))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
