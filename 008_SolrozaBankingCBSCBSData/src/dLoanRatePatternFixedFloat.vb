@@ -2,7 +2,7 @@ Public Class dLoanRatePatternFixedFloat
     Inherits Solroza.Banking.CBS.CBSData.DataCommon
 
     Protected Const gModuleName = "Solroza.Banking.CBS.CBSData.ddLoanRatePatternFixedFloat"
-    Protected Const TableName = "dLoanRatePatternFixedFloat"
+    Protected Const TableName = "LoanRatePatternFixedFloat"
 
     ''' <summary>
     ''' Returns the patterns whose month column equals intMonth.
@@ -94,7 +94,7 @@ Public Class dLoanRatePatternFixedFloat
     Public Function GetList() As DataTable
         Dim dt As DataTable = Nothing
         Try
-            Dim sSql As String = String.Format("SELECT * FROM {0} ORDER BY Code", "LoanRatePatternFixedFloat")
+            Dim sSql As String = String.Format("SELECT * FROM {0} ORDER BY Code", TableName)
             dt = OpenDataTable(sSql, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName, True)
