@@ -173,10 +173,12 @@ Public Class dSTaxApplyLog
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Dim row As DataRow
+            Dim lastAuto As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each row In rs.Rows
                 ' Only new rows get a fresh auto; modified rows keep their existing key.
                 If row.RowState = DataRowState.Added Then
-                    row("auto") = GetNextSTaxAuto(row("BranchCode"))
+                    Dim br As Integer = CInt(row("BranchCode"))
+                    row("auto") = NextNumberInSave(lastAuto, br, Function() GetNextSTaxAuto(br))
                 End If
             Next
             Return UpdateDataTable(rs, True)
@@ -213,7 +215,7 @@ Public Class dSTaxApplyLog
                 ' Finds each log entry whose transaction (refno = auto, same date and branch)
                 ' shares a tdbatchnumber with another, system-generated transaction matching the
                 ' type/crdr/actype filter. That other row's auto is stored as plrefno.
-                sQry = " update staxapplylog s set s.plrefno  = (select b.Auto from staxapplylog s, " & _
+                sQry = " update staxapplylog s set s.plrefno  = (select b.Auto from " & _
                     " (select a.auto  as MainAuto,a.refno,d.* from dailytransactions d," & _
                     " (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode from staxapplylog s, dailytransactions d  where s.refno = d.auto and s.refdate = d.trndate " & _
                     " and d.branchcode = s.branchcode ) a " & _
@@ -221,7 +223,7 @@ Public Class dSTaxApplyLog
                     " and d.tdbatchnumber =a.tdbatchnumber " & _
                     " and d.auto <> a.refno) b" & _
                     " where(s.auto = b.mainauto And s.status = 0 And NVL(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode ))" & _
-                    " where s.refno in (select b.Auto from staxapplylog s, " & _
+                    " where exists (select b.Auto from " & _
                     " (select a.auto  as MainAuto,a.refno,d.* from dailytransactions d," & _
                     " (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode from staxapplylog s, dailytransactions d  where s.refno = d.auto and s.refdate = d.trndate " & _
                     " and d.branchcode = s.branchcode ) a " & _
@@ -264,7 +266,7 @@ Public Class dSTaxApplyLog
 
                 ' Oracle has no UPDATE ... FROM, so the new values come from a subquery that must
                 ' return exactly one row for the given RefNo.
-                sQry = " update dailytransactions set (Amount,ActualCharge,currencyAmount) = " & _
+                sQry = " update dailytransactions t set (Amount,ActualCharge,currencyAmount) = " & _
                     " (select d.amount-round(nvl(s.charges,0),2),case when d.ActualCharge = 0 then 0 else d.ActualCharge - round(nvl(s.charges,0),2) end ,d.currencyAmount - round(nvl(s.charges,0),2) from staxapplylog s, dailytransactions d where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
                     " and d.branchcode =" & pBranchId & _
                     " and s.plRefno=d.auto and s.branchcode = d.branchcode " & _
@@ -273,10 +275,14 @@ Public Class dSTaxApplyLog
                     " and s.status not in(2,9)" & _
                     " and NVL(s.plRefno ,0)<>0" & _
                     " and s.RefNo = " & mRefNo & _
-                    ") "
+                    " and d.rowid = t.rowid" & _
+                    ") " & _
+                    " where t.rowid in (select d.rowid from staxapplylog s, dailytransactions d where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
+                    " and d.branchcode =" & pBranchId & " and s.plRefno=d.auto and s.branchcode = d.branchcode and NVL(s.ledgercode,0)>0" & _
+                    " and s.plAcno = " & pPlACNo & " and s.status not in(2,9) and NVL(s.plRefno ,0)<>0 and s.RefNo = " & mRefNo & ")"
                 ExecuteQuery(sQry, True, 180)
 
-                sQry = " update BranchGLPL set ClosingBalance = (select ClosingBalance -round(NVL(s.charges,0),2)  from staxapplylog s, dailytransactions d,BranchGLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
+                sQry = " update BranchGLPL t set ClosingBalance = (select ClosingBalance -round(NVL(s.charges,0),2)  from staxapplylog s, dailytransactions d,BranchGLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
                " and d.branchcode =" & pBranchId & _
                " and s.plRefno=d.auto and s.branchcode = d.branchcode" & _
                " and NVL(s.ledgercode,0)>0" & _
@@ -285,11 +291,16 @@ Public Class dSTaxApplyLog
                " and NVL(s.plRefno ,0)<>0" & _
                " and s.RefNo = " & mRefNo & _
                " and b.branchcode = d.branchcode and b.Acno = " & pPlACNo & _
-               ")"
+               " and b.rowid = t.rowid" & _
+               ")" & _
+               " where t.rowid in (select b.rowid from staxapplylog s, dailytransactions d,BranchGLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
+               " and d.branchcode =" & pBranchId & " and s.plRefno=d.auto and s.branchcode = d.branchcode and NVL(s.ledgercode,0)>0" & _
+               " and s.plAcno = " & pPlACNo & " and s.status not in(2,9) and NVL(s.plRefno ,0)<>0 and s.RefNo = " & mRefNo & _
+               " and b.branchcode = d.branchcode and b.Acno = " & pPlACNo & ")"
 
                 ExecuteQuery(sQry, True, 180)
 
-                sQry = " update GLPL set Clearbalance = (select Clearbalance -round(NVL(s.charges,0),2)  from staxapplylog s, dailytransactions d, GLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
+                sQry = " update GLPL t set Clearbalance = (select Clearbalance -round(NVL(s.charges,0),2)  from staxapplylog s, dailytransactions d, GLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
                 " and d.branchcode =" & pBranchId & _
                 " and s.plRefno=d.auto and s.branchcode = d.branchcode" & _
                 " and NVL(s.ledgercode,0)>0" & _
@@ -298,7 +309,12 @@ Public Class dSTaxApplyLog
                 " and NVL(s.plRefno ,0)<>0" & _
                 " and s.RefNo = " & mRefNo & _
                 " and b.Acno = " & pPlACNo & _
-                ")"
+                " and b.rowid = t.rowid" & _
+                ")" & _
+                " where t.rowid in (select b.rowid from staxapplylog s, dailytransactions d, GLPL b where refdate = '" & GetDateStringForSQL(pRefDate, False) & "'" & _
+                " and d.branchcode =" & pBranchId & " and s.plRefno=d.auto and s.branchcode = d.branchcode and NVL(s.ledgercode,0)>0" & _
+                " and s.plAcno = " & pPlACNo & " and s.status not in(2,9) and NVL(s.plRefno ,0)<>0 and s.RefNo = " & mRefNo & _
+                " and b.Acno = " & pPlACNo & ")"
 
                 ExecuteQuery(sQry, True, 180)
 
