@@ -25,7 +25,7 @@ Public Class dSTaxMaster
             mTable = OpenDataTable(tSQL, TableName)
             ' The next code is one above the highest stored code; for example, codes 1 to 7 give
             ' 8.
-            AutoNo = mTable.Rows(0).Item(0) + 1
+            AutoNo = Val(mTable.Rows(0).Item(0) & "") + 1
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AutoNo", gModuleName)
         End Try
