@@ -67,6 +67,7 @@ Public Class dSTaxPatterns
             Dim mAutoNo As Double = GetNextAutoNo(TableName)
             Dim PatternCode, Slab As Int16
             Dim dr As DataRow
+            Dim lastSlab As New System.Collections.Generic.Dictionary(Of String, Integer)
             For Each dr In rs.Rows
                 If dr.RowState = DataRowState.Added Then
                     dr("auto") = mAutoNo
@@ -85,7 +86,8 @@ Public Class dSTaxPatterns
                     If Slab = 0 Then
                         ' This runs after the pattern code is set, so the slab is numbered within
                         ' that pattern; a new pattern starts at 1.
-                        dr("Slab") = GetNextSlabID(dr("TaxCode"), dr("PatternCode"))
+                        ' Rows of one pattern added together count up from the first.
+                        dr("Slab") = NextNumberInSave(lastSlab, dr("TaxCode") & "|" & dr("PatternCode"), Function() GetNextSlabID(dr("TaxCode"), dr("PatternCode")))
                     End If
                 End If
             Next dr
