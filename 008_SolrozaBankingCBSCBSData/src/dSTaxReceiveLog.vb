@@ -200,11 +200,13 @@ Public Class dSTaxReceiveLog
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Dim r As DataRow
+            Dim mLastAuto As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each r In rs.Rows
-                ' Only added rows get a new key, so modified rows keep their Auto. The key is read
-                ' from saved rows, not from other rows pending in rs.
+                ' Only added rows get a new key, so modified rows keep their Auto. The first key of
+                ' a branch is read from saved rows; later added rows of that branch follow on.
                 If r.RowState = DataRowState.Added Then
-                    r!auto = GetNextSTaxAuto(CInt(r!BranchCode))
+                    Dim mBranch As Integer = CInt(r!BranchCode)
+                    r!auto = NextNumberInSave(mLastAuto, mBranch, Function() GetNextSTaxAuto(mBranch))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
@@ -244,8 +246,8 @@ Public Class dSTaxReceiveLog
             ' Oracle fails a scalar subquery update when the subquery yields more than one row, so
             ' each entry must match exactly one such transaction.
             If DBType = DataBaseTypeEnum.Oracle Then
-                mSql = " update STaxReceiveLog s set s.plrefno" & " " & " = (select b.Auto" & " " & "from STaxReceiveLog s, " & " " & "(select a.auto " & " " & "as MainAuto,a.refno,d.* from dailytransactions d, (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode" & " " & "from STaxReceiveLog s, dailytransactions d " & " " & "where s.refno = d.auto and s.refdate = d.trndate " & " " & "and d.branchcode = s.branchcode ) a " & " " & "where(Type = 15 And crdr < 4 And actype = 2 And systemgenerated = 1) and d.tdbatchnumber =a.tdbatchnumber " & " " & "and d.auto <> a.refno) b where(s.auto = b.mainauto And s.status = 0 And NVL(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode )) " & _
-                   "where s.refno in (select b.Auto" & " " & "from STaxReceiveLog s, " & " " & "(select a.auto " & " " & "as MainAuto,a.refno,d.* from dailytransactions d, (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode" & " " & "from STaxReceiveLog s, dailytransactions d " & " " & "where s.refno = d.auto and s.refdate = d.trndate " & " " & "and d.branchcode = s.branchcode ) a " & " " & "where(Type = 15 And crdr < 4 And actype = 2 And systemgenerated = 1) and d.tdbatchnumber =a.tdbatchnumber " & " " & "and d.auto <> a.refno) b where(s.auto = b.mainauto And s.status = 0 And NVL(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode )) "
+                mSql = " update STaxReceiveLog s set s.plrefno" & " " & " = (select b.Auto" & " " & "from " & " " & "(select a.auto " & " " & "as MainAuto,a.refno,d.* from dailytransactions d, (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode" & " " & "from STaxReceiveLog s, dailytransactions d " & " " & "where s.refno = d.auto and s.refdate = d.trndate " & " " & "and d.branchcode = s.branchcode ) a " & " " & "where(Type = 15 And crdr < 4 And actype = 2 And systemgenerated = 1) and d.tdbatchnumber =a.tdbatchnumber " & " " & "and d.auto <> a.refno) b where(s.auto = b.mainauto And s.status = 0 And NVL(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode )) " & _
+                   "where exists (select b.Auto" & " " & "from " & " " & "(select a.auto " & " " & "as MainAuto,a.refno,d.* from dailytransactions d, (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode" & " " & "from STaxReceiveLog s, dailytransactions d " & " " & "where s.refno = d.auto and s.refdate = d.trndate " & " " & "and d.branchcode = s.branchcode ) a " & " " & "where(Type = 15 And crdr < 4 And actype = 2 And systemgenerated = 1) and d.tdbatchnumber =a.tdbatchnumber " & " " & "and d.auto <> a.refno) b where(s.auto = b.mainauto And s.status = 0 And NVL(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode )) "
             Else
                 mSql = " update STaxReceiveLog set plrefno" & " " & " = b.Auto" & " " & "from STaxReceiveLog s, " & " " & "(select a.auto " & " " & "as MainAuto,a.refno,d.* from dailytransactions d, (select s.Auto, d.tdbatchnumber,s.refNo,s.refdate,s.BranchCode" & " " & "from STaxReceiveLog s, dailytransactions d " & " " & "where s.refno = d.auto and s.refdate = d.trndate " & " " & "and d.branchcode = s.branchcode ) a " & " " & "where(Type = 15 And crdr < 4 And actype = 2 And systemgenerated = 1) and d.tdbatchnumber =a.tdbatchnumber " & " " & "and d.auto <> a.refno) b where(s.auto = b.mainauto And s.status = 0 And isnull(s.plrefno, 0) <> b.auto and b.branchcode = s.branchcode )"
             End If
@@ -270,10 +272,20 @@ Public Class dSTaxReceiveLog
 
                 ' Charges are rounded to 2 places before subtraction: amount 118.00 with charges
                 ' 18.004 becomes 100.00. An ActualCharge of 0 stays 0 rather than going negative.
-                msQL = " update dailytransactions set (Amount,ActualCharge,currencyAmount)" & _
+                msQL = " update dailytransactions d set (Amount,ActualCharge,currencyAmount)" & _
                           " = " & _
                           " (select d.amount-round(nvl(s.charges,0),2),case when d.ActualCharge = 0 then 0 else d.ActualCharge - round(nvl(s.charges,0),2) end ,d.currencyAmount - round(nvl(s.charges,0),2)" & _
-                          " from STaxReceiveLog s, dailytransactions d" & _
+                          " from STaxReceiveLog s" & _
+                          " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
+                          " and s.plRefno=d.auto" & _
+                          " and s.branchcode = d.branchcode " & _
+                          " and NVL(s.ledgercode,0)>0" & _
+                          " and s.plAcno = " & pPlACNo & _
+                          " and s.status not in(2,9)" & _
+                          " and NVL(s.plRefno ,0)<>0" & _
+                          " and s.RefNo = " & mRefNo & _
+                          ") " & _
+                          " where exists (select 1 from STaxReceiveLog s" & _
                           " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
                           " and s.plRefno=d.auto" & _
                           " and s.branchcode = d.branchcode " & _
@@ -286,9 +298,9 @@ Public Class dSTaxReceiveLog
                 ' Every statement skips entries with status 2 or 9. This must run before
                 ' MarkStatusVoucherGenerated, or no rows will match.
                 Call ExecuteQuery(msQL, True, 180)
-                msQL = " update BranchGLPL set ClosingBalance =" & _
-                          " (select ClosingBalance -round(NVL(s.charges,0),2) " & _
-                          " from STaxReceiveLog s, dailytransactions d,BranchGLPL b" & _
+                msQL = " update BranchGLPL b set ClosingBalance =" & _
+                          " (select b.ClosingBalance -round(NVL(s.charges,0),2) " & _
+                          " from STaxReceiveLog s, dailytransactions d" & _
                           " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
                           " and s.plRefno=d.auto" & _
                           " and s.branchcode = d.branchcode" & _
@@ -299,14 +311,25 @@ Public Class dSTaxReceiveLog
                           " and s.RefNo = " & mRefNo & _
                           " and b.branchcode = d.branchcode" & _
                           " and b.Acno = " & pPlACNo & _
+                          ")" & _
+                          " where b.Acno = " & pPlACNo & " and exists (select 1 from STaxReceiveLog s, dailytransactions d" & _
+                          " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
+                          " and s.plRefno=d.auto" & _
+                          " and s.branchcode = d.branchcode" & _
+                          " and NVL(s.ledgercode,0)>0" & _
+                          " and s.plAcno = " & pPlACNo & _
+                          " and s.status not in(2,9)" & _
+                          " and NVL(s.plRefno ,0)<>0" & _
+                          " and s.RefNo = " & mRefNo & _
+                          " and b.branchcode = d.branchcode" & _
                           ")"
                 Call ExecuteQuery(msQL, True, 180)
 
                 ' GLPL is matched on Acno only, with no branch, so one balance absorbs charges
                 ' from every branch.
-                msQL = " update GLPL set Clearbalance =" & _
-                          " (select Clearbalance -round(NVL(s.charges,0),2) " & _
-                          " from STaxReceiveLog s, dailytransactions d, GLPL b" & _
+                msQL = " update GLPL b set Clearbalance =" & _
+                          " (select b.Clearbalance -round(NVL(s.charges,0),2) " & _
+                          " from STaxReceiveLog s, dailytransactions d" & _
                           " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
                           " and s.plRefno=d.auto" & _
                           " and s.branchcode = d.branchcode" & _
@@ -316,6 +339,16 @@ Public Class dSTaxReceiveLog
                           " and NVL(s.plRefno ,0)<>0" & _
                           " and s.RefNo = " & mRefNo & _
                           " and b.Acno = " & pPlACNo & _
+                          ")" & _
+                          " where b.Acno = " & pPlACNo & " and exists (select 1 from STaxReceiveLog s, dailytransactions d" & _
+                          " where refdate = '" & GetDateStringForSQL(CDate(pRefDate), False) & "' and d.branchcode =" & pBranchId & _
+                          " and s.plRefno=d.auto" & _
+                          " and s.branchcode = d.branchcode" & _
+                          " and NVL(s.ledgercode,0)>0" & _
+                          " and s.plAcno = " & pPlACNo & _
+                          " and s.status not in(2,9)" & _
+                          " and NVL(s.plRefno ,0)<>0" & _
+                          " and s.RefNo = " & mRefNo & _
                           ")"
                 Call ExecuteQuery(msQL, True, 180)
 
