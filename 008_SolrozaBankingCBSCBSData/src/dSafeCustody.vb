@@ -44,9 +44,11 @@ Public Class dSafeCustody
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             ' Only added rows get a number. Rows already stored keep theirs.
+            Dim nextNos As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each dtRow As DataRow In rs.Rows
                 If dtRow.RowState = DataRowState.Added Then
-                    dtRow("ReceiptNo") = GetNextReceiptNo(dtRow("BranchCode"))
+                    Dim brCode As Integer = CInt(dtRow("BranchCode"))
+                    dtRow("ReceiptNo") = NextNumberInSave(nextNos, brCode, Function() GetNextReceiptNo(brCode))
                 End If
             Next
 
