@@ -95,7 +95,7 @@ Public Class dSalaryBagEmpTransactions
             strSql = "Select SM.OrgCode, SM.DeptCode, SM.EmpCode, SM.EmpName, SM.SalaryAmt, SM.PayMode, st.EmpCode as TrnEmpCode,st.Status " & _
                 "from SalaryBagEmpMaster SM left outer join SalaryBagEmpTransactions ST " & _
                 "on ST.OrgCode=SM.OrgCode and ST.DeptCode=SM.DeptCode and ST.EmpCode=SM.EmpCode" & _
-                " Where ST.branchcode = " & pBranchCode & _
+                " and ST.branchcode = " & pBranchCode & _
                 " and ST.OrgCode = " & pOrgCode & _
                 " and ST.DeptCode = " & pDeptCode
 
@@ -105,7 +105,7 @@ Public Class dSalaryBagEmpTransactions
                 strSql = strSql & " and ST.BagRefNo='" & pRefNo.Trim.Replace("'", "''") & "' "
             End If
 
-            strSql = strSql & " Order by SM.EmpCode"
+            strSql = strSql & " Where SM.OrgCode = " & pOrgCode & " and SM.DeptCode = " & pDeptCode & " Order by SM.EmpCode"
 
             Return OpenDataTable(strSql, TableName, True)
 
@@ -185,16 +185,17 @@ Public Class dSalaryBagEmpTransactions
                     strSql = "Update SalaryBagEmpMaster  SM  set (EmpName,SalaryAmt,PayMode) = " & _
                                 "(select ST.EmpName, ST.SalaryAmt, ST.PayMode from SalaryBagEmpTransactions  ST " & _
                                 "where ST.OrgCode = SM.OrgCode and ST.DeptCode = SM.DeptCode and ST.EmpCode = SM.EmpCode " & _
-                                "and (SM.OrgCode, SM.DeptCode, SM.EmpCode) in   " & _
+                                "and UPPER(ST.BagRefNo)='" & pRefNo.Trim.ToUpper.Replace("'", "''") & "') " & _
+                                "where (SM.OrgCode, SM.DeptCode, SM.EmpCode) in   " & _
                                 " (Select ST.OrgCode,ST.DeptCode,ST.EmpCode   from SalaryBagEmpTransactions  ST   " & _
                                 " where ST.OrgCode=" & pOrgCode & _
                                 " and ST.DeptCode=" & pDeptCode & _
                                 " and UPPER(BagRefNo)='" & pRefNo.Trim.ToUpper.Replace("'", "''") & "')" & _
-                                ") "
+                                " "
                 Else
                     ' The SQL Server form joins master and bag on the same three codes; here
                     ' the reference is matched as given, neither trimmed nor upper-cased.
-                    strSql = "Update SalaryBagEmpMaster  set EmpName = ST.EmpName, SalaryAmt=ST.SalaryAmt, PayMode=ST.PayMode " & _
+                    strSql = "Update SM  set EmpName = ST.EmpName, SalaryAmt=ST.SalaryAmt, PayMode=ST.PayMode " & _
                         "from SalaryBagEmpTransactions  ST, SalaryBagEmpMaster SM " & _
                                 "where ST.OrgCode = SM.OrgCode and ST.DeptCode=SM.DeptCode and ST.EmpCode=SM.EmpCode and ST.OrgCode=" & pOrgCode & _
                                 " and ST.DeptCode=" & pDeptCode & _
@@ -326,9 +327,9 @@ Public Class dSalaryBagEmpTransactions
 
         Try
             If DBType = DataBaseTypeEnum.ORACLE Then
-                strSql = "Update SalaryBagDetails set status = 1 where BranchCode in (select B.Code from SalaryBagDetails S, Branchmaster B where S.BranchCode=B.Code and S.ExecutionDate<=B.WorkingDate )"
+                strSql = "Update SalaryBagDetails S set status = 1 where exists (select 1 from Branchmaster B where S.BranchCode=B.Code and S.ExecutionDate<=B.WorkingDate )"
             Else
-                strSql = "Update SalaryBagDetails set status = 1 from SalaryBagDetails S, Branchmaster B where S.BranchCode=B.Code and S.ExecutionDate<=B.WorkingDate "
+                strSql = "Update S set status = 1 from SalaryBagDetails S, Branchmaster B where S.BranchCode=B.Code and S.ExecutionDate<=B.WorkingDate "
             End If
             ExecuteQuery(strSql, True, 180)
 
