@@ -195,6 +195,7 @@ Public Class dSecurityDataHistory
             ' is.
             sSql = "update securitydetails set stockvalue = " & mNewval & " where acno = " & mAcno & " and limitno = " & mLimitNo
             ExecuteQuery(sSql, True, 180)
+            UpdateSecurityValue = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
