@@ -185,14 +185,16 @@ Public Class dSecurityMastDet : Inherits DataCommon
                 Sql = "update securityMastDet set valuen= " & mNewval & _
                   " from SecurityData sd,Securitynature sn where  acno = " & _
                   mAcno & " and limitnumber = " & mLimitNo & _
-                  " and securitybasecode  = " & mSecCode & _
-                  " and fieldnumber = 99 and sd.securitycode = sn.code "
+                  " and securityMastDet.securitybasecode  = " & mSecCode & _
+                  " and securityMastDet.fieldnumber = 99 and sd.securitycode = sn.code " & _
+                  " and securityMastDet.SecurityId = sd.SecurityId "
             End If
 
             ' The two updates are issued as separate calls, detail value first, then stock value.
             ExecuteQuery(Sql, True, 180)
             Sql = "update securitydetails set stockvalue = " & mNewval & " where acno = " & mAcno & " and limitno = " & mLimitNo
             ExecuteQuery(Sql, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
