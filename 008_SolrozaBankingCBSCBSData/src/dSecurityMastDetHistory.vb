@@ -166,12 +166,13 @@ Public Class dSecurityMastDetHistory : Inherits DataCommon
         Dim Sql As String
         Try
             ' This writes to securityMastDet and securitydetails, not to the history table, using
-            ' the UPDATE ... FROM form whatever the database type.
+            ' a subquery to pick the account's securities so the same form runs on either database type.
             Sql = "update securityMastDet set valuen= " & mNewval & _
+                       " where securitybasecode  = " & mSecCode & _
+                       " and fieldnumber = 99 and securityid in (select sd.securityid" & _
                        " from SecurityData sd,Securitynature sn where  acno = " & _
                        mAcno & " and limitnumber = " & mLimitNo & _
-                       " and securitybasecode  = " & mSecCode & _
-                       " and fieldnumber = 99 and sd.securitycode = sn.code "
+                       " and sd.securitycode = sn.code)"
             ' The two updates are issued as separate calls, detail value first, then stock value.
             ExecuteQuery(Sql, True, 180)
             Sql = "update securitydetails set stockvalue = " & mNewval & " where acno = " & mAcno & " and limitno = " & mLimitNo
