@@ -120,6 +120,7 @@ Public Class dSecurityMaster : Inherits DataCommon
                         " and sd.FieldNumber<>99 and sd.status<>9) " & _
                         " where sd.FieldNumber<>99 and sd.status<>9 and sd.SecurityId=" & pSecurityId & _
                         " and sd.SecurityBaseCode=" & pSecurityBaseCode & _
+                        " and exists (select 1 from SecurityMastDet det2 where det2.SecurityId=sd.SecurityId and det2.SecurityBaseCode=sd.SecurityBaseCode and det2.FieldNumber=sd.FieldNumber) " & _
                         " and sd.SecurityId in " & _
                         " (Select " & _
                         " sd1.securityid" & _
