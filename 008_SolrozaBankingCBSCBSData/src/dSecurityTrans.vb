@@ -29,12 +29,12 @@ Public Class dSecurityTrans : Inherits DataCommon
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Dim iTransID As Integer
         Try
-            ' iTransID is always 0 here, so every call draws a new Auto from GetNextAutoNo and
-            ' writes it to the first row only. Other rows keep their Auto.
-            If iTransID = 0 Then
+            ' A newly added first row draws a new Auto from GetNextAutoNo, written to that row
+            ' only. An existing first row and all other rows keep their Auto.
+            If dt.Rows(0).RowState = DataRowState.Added Then
                 iTransID = GetNextAutoNo(TableName)
+                dt.Rows(0).Item("Auto") = iTransID
             End If
-            dt.Rows(0).Item("Auto") = iTransID
             InsertUpdateRecord = UpdateDataTable(dt)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
