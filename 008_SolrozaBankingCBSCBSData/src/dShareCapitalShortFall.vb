@@ -34,17 +34,19 @@ Public Class dShareCapitalShortFall
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim dblCode As Long = 0
         Try
-            ' Only the first row is checked. On Oracle, when that row is an added row, its Auto
-            ' comes from the SEQ_ShareCapitalShortFall sequence. Later rows, and rows on other
+            ' Every row is checked. On Oracle, each added row gets its Auto from the
+            ' SEQ_ShareCapitalShortFall sequence. Other rows, and rows on other
             ' database types, keep whatever Auto they hold. An empty table skips the sequence
             ' call.
             If rs.Rows.Count <> 0 Then
                 'If Insertion use sequence function for getting Auto
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                    If rs.Rows(0).RowState = DataRowState.Added Then
-                        dblCode = GetNextSequenceValue("SEQ_ShareCapitalShortFall")
-                        rs.Rows(0).Item("Auto") = dblCode
-                    End If
+                    For Each dr As DataRow In rs.Rows
+                        If dr.RowState = DataRowState.Added Then
+                            dblCode = GetNextSequenceValue("SEQ_ShareCapitalShortFall")
+                            dr.Item("Auto") = dblCode
+                        End If
+                    Next
                 End If
             End If
 
