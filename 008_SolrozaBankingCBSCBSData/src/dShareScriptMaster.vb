@@ -210,7 +210,7 @@ Public Class dShareScriptMaster
             ' The row cap is written as rownum on Oracle and as TOP otherwise. NoofScript defaults
             ' to 100.
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                strQuery = "select * From sharescriptmaster where " & strWhereCond & " and rownum <= " & NoofScript & " order by CompanyName"
+                strQuery = "select * From (select * From sharescriptmaster where (" & strWhereCond & ") order by CompanyName) where rownum <= " & NoofScript
             Else
                 strQuery = "select top " & NoofScript & " * From sharescriptmaster where " & strWhereCond & " order by CompanyName "
             End If
