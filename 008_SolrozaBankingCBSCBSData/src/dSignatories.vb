@@ -29,11 +29,13 @@ Public Class dSignatories
 
     Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
+            Dim nextAuto As New System.Collections.Generic.Dictionary(Of Integer, Integer)
             For Each row As DataRow In rs.Rows
                 If row.RowState = DataRowState.Added Then
                     ' The number is max(Auto)+1 over rows already saved for that branch. Rows
-                    ' added earlier in this loop are not yet in the database.
-                    row.Item("Auto") = GetNextSignatoriesAuto(CType(row.Item("BranchCode"), Integer))
+                    ' added later in this loop for the same branch continue from that number.
+                    Dim branch As Integer = CType(row.Item("BranchCode"), Integer)
+                    row.Item("Auto") = NextNumberInSave(nextAuto, branch, Function() GetNextSignatoriesAuto(branch))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
