@@ -292,6 +292,7 @@ Public Class dSignatures
             ' The header fields are filled only when the report definition loads, but blndata
             ' is set to True and m_Report is returned either way.
             If oRptData.GetReport(9009, RptFileTypeEnum.CrystalReport, True) Then
+                oRptData.m_Report.Database.Tables(0).SetDataSource(rs)
                 With oRptData.m_Report.ReportDefinition
                     ' These object names must match the report layout, and CType fails if an
                     ' object is not a TextObject.
@@ -563,9 +564,9 @@ Public Class dSignatures
                 If DBType = DataBaseTypeEnum.Oracle Then
                     strSQL = "select m.name,scrollid,mt.amount as cramt,mt.acno,mt.actype,mt.crdr, " & _
                                                 " (select Sum(b.Amount) from " & mCurSql & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode " & _
-                                                "and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and trndate='" & mScrollDate.ToString(SQLDATEFORMAT, usCulture) & "' and rownum < 2) as crdr3amt, " & _
+                                                "and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and trndate='" & mScrollDate.ToString(SQLDATEFORMAT, usCulture) & "') as crdr3amt, " & _
                                                 " (select Sum(b.Amount) from " & mCurSql & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode " & _
-                                                "and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised=1 and trndate='" & mScrollDate.ToString(SQLDATEFORMAT, usCulture) & "' and rownum < 2) as crdr6amt, " & _
+                                                "and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised=1 and trndate='" & mScrollDate.ToString(SQLDATEFORMAT, usCulture) & "') as crdr6amt, " & _
                                                 " mt.acno as macno,a.alphacode as mactype,(select alphacode from users where code = mt.operator) as operator, " & _
                                                 "(select alphacode from users where code = mt.supervisor) as supervisor,  mt.entrynode , mt.auto,mt.currencyCode,mt.Particulars  from " & mCurSql & " mt, accounttype a, accounts m " & _
                                                 " where UPPER(a.CurrencyCode) = UPPER(m.CurrencyCode) and mt.Type  = 8 and mt.actype = a.code and m.acno = mt.acno and mt.scrollid > 0  " & _
@@ -586,9 +587,9 @@ Public Class dSignatures
                 If DBType = DataBaseTypeEnum.Oracle Then
                     strSQL = "select m.name,scrollid,mt.Amount as cramt,mt.acno,mt.actype,mt.crdr, " & _
                                                 " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode " & _
-                                                "and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and rownum < 2) as crdr3amt, " & _
+                                                "and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1) as crdr3amt, " & _
                                                 " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode " & _
-                                                "and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and rownum < 2) as crdr6amt, " & _
+                                                "and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1) as crdr6amt, " & _
                                                 " mt.acno as macno,a.alphacode as mactype, (select alphacode from users where code = mt.operator) as operator, " & _
                                                 "(select alphacode from users where code = mt.supervisor) as supervisor,  mt.entrynode , mt.auto,mt.currencyCode,mt.Particulars  from dailytransactions mt, accounttype a, accounts m " & _
                                                 " where mt.Type  = 8 and a.currencycode=m.currencycode and mt.actype=m.actype and mt.actype = a.code and m.acno = mt.acno and mt.scrollid > 0 " & strCurrency & " and " & _
@@ -756,7 +757,7 @@ Public Class dSignatures
                 ' ROWNUM is assigned before ORDER BY. The sort therefore runs in the inner
                 ' query, and the outer query keeps its first row.
                 strSQL = "SELECT * FROM (SELECT " & dbHelper.GetFieldNames(TableName) & " FROM Signatures WHERE AcNo = " & _
-                            pAcNo & " AND (SignatoriesNo IS NULL OR SignatoriesNo=0) AND (EmpCode IS NOT NULL AND EmpCode <> '') AND NVL(Status,0) <> 9 AND NVL(Authorised,0)=1 And (Sign is not null or Photo is not null) ORDER BY EmpCode) WHERE RowNum < 2"
+                            pAcNo & " AND (SignatoriesNo IS NULL OR SignatoriesNo=0) AND (EmpCode IS NOT NULL) AND NVL(Status,0) <> 9 AND NVL(Authorised,0)=1 And (Sign is not null or Photo is not null) ORDER BY EmpCode) WHERE RowNum < 2"
             Else
                 strSQL = "SELECT TOP 1 " & dbHelper.GetFieldNames(TableName) & " FROM Signatures WHERE AcNo = " & _
                             pAcNo & " AND (SignatoriesNo IS NULL OR SignatoriesNo=0) AND (EmpCode IS NOT NULL AND EmpCode <> '') AND ISNULL(Status,0) <> 9 AND ISNULL(Authorised,0)=1 And (Sign is not null or Photo is not null) ORDER BY EmpCode"
