@@ -76,8 +76,8 @@ Public Class dSocietyResolution
         Try
             ' Only the status 0 row counts as current. If several exist, the earliest entrydate
             ' wins. A null amount reads as 0.
-            Return CType(ExecuteScalar(" select top 1 isnull(amount,0) from RegulatoryCapital " & _
-                                " where status=0 order by entrydate ", True), Decimal)
+            Return CType(ExecuteScalar(" select " & GetIsNullForSQL() & "(amount,0) from RegulatoryCapital " & _
+                                " where status=0 and entrydate = (select min(entrydate) from RegulatoryCapital where status=0) ", True), Decimal)
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRegulatoryCapital", gModuleName, True)
@@ -97,7 +97,7 @@ Public Class dSocietyResolution
 
             ' Values are positional: amount, status 0, operator and server time. The table's
             ' column order must match.
-            SQLCmd = "insert into RegulatoryCapital values (" & amount & ",0," & opr & ",getdate())"
+            SQLCmd = "insert into RegulatoryCapital values (" & amount & ",0," & opr & ",CURRENT_TIMESTAMP)"
             Return (ExecuteQuery(SQLCmd, True, 180) <> 0)
 
         Catch ex As Exception
