@@ -93,7 +93,7 @@ Public Class dStaffSalary
         Dim strSQL As String
 
         Try
-            pFileName = Replace(pFileName, "'", "`")
+            pFileName = EscapeSqlText(pFileName)
             strSQL = "Select " & dbHelper.GetFieldNames(TableName) & " from StaffSalary where UPPER(FileName) = N'" & pFileName.ToUpper & "'"
             ds = OpenDataTable(strSQL, TableName, True)
             If ds.Rows.Count > 0 Then Return True
@@ -598,9 +598,9 @@ Public Class dStaffSalary
             End If
             oReturnedAmount = CType(oTempStaffAuto, Decimal)
             If oReturnedAmount > 0 Then
-                strSQL = "select * from staffsalary where isnull(status,0) <> 9 and salary > " & oReturnedAmount & " and filename = '" & sFileName & "'"
+                strSQL = "select * from staffsalary where " & GetIsNullForSQL() & "(status,0) <> 9 and salary > " & oReturnedAmount & " and filename = '" & sFileName & "'"
             ElseIf oReturnedAmount < 0 Then
-                strSQL = "select * from staffsalary where isnull(status,0) <> 9 and salary < " & oReturnedAmount & " and filename = '" & sFileName & "'"
+                strSQL = "select * from staffsalary where " & GetIsNullForSQL() & "(status,0) <> 9 and salary < " & oReturnedAmount & " and filename = '" & sFileName & "'"
             Else
                 Return False
             End If
@@ -627,7 +627,7 @@ Public Class dStaffSalary
             strGetNPAStatus.Append("select i.Accountno as AcNo,i.Auto,i.Salary," & _
                                 "i.trndate ,i.ChequeNumber as ChequeNo,abs(i.Salary) as Amount,i.RecurnCharges as ReturnCharges," & _
                                 "i.returnreason,(select reasonhead from returnreason where UPPER(langid) ='EN-US' and code = i.ReturnReason) ReaDesc1, a.name ,a.actype,t.accountname,t.alphacode, a.CurrencyCode,b.citycode " & _
-                                " from staffsalary i,branchmaster b,accounts a ,accounttype t Where i.Accountno = a.Acno And i.branchcode = b.Code and a.actype = t.code  and UPPER(a.currencycode) = UPPER(t.currencycode) and isnull(i.status,0) = 9 and returnreason <> 0")
+                                " from staffsalary i,branchmaster b,accounts a ,accounttype t Where i.Accountno = a.Acno And i.branchcode = b.Code and a.actype = t.code  and UPPER(a.currencycode) = UPPER(t.currencycode) and " & GetIsNullForSQL() & "(i.status,0) = 9 and returnreason <> 0")
 
             strGetNPAStatus.Append(" and a.acno between " & StAcno & " and " & EndAcno & " and i.trndate between '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Endate, False) & "'")
             strGetNPAStatus.Append(" and a.branchcode  between " & Sbrcode & " and " & eBrcode & " and i.BranchCode between " & Sbrcode & " and " & eBrcode)
@@ -645,13 +645,13 @@ Public Class dStaffSalary
     Public Function IsStaffsalaryApproved(pFileName As String, intSprId As Integer) As DataTable
         Dim strSQL As String
         Try
-            pFileName = Replace(pFileName, "'", "`")
+            pFileName = EscapeSqlText(pFileName)
             strSQL = " select abs(s.Salary) as Amount, " & _
                     " case when s.branchcode=a.branchcode then case when S.Salary > 0 then t.CreditTransfer else t.DebitTransfer end else case when s.Salary > 0 " & _
                     " then t.ibCreditTransfer else t.ibDebitTransfer end end as compareamount,t2.ApprovalLimit as compareamount2," & GetIsNullForSQL() & "(ap.status,0) as ApprovedStatus," & GetIsNullForSQL() & "(ap.approvedopr,0) approvedopr from Staffsalary s" & _
                     " left outer join StaffsalaryApproval ap on UPPER(s.FileName)=UPPER(ap.SalaryFileName) , accounts a, branchtrnlimit t,  " & _
                     " PassingLevel_Net t2,Users u,BranchMaster b   where s.AccountNo=a.acno and a.CurrencyCode = t.currencycode and s.BranchCode=t.branchcode  and a.CurrencyCode = t2.currencycode " & _
-                    "and t2.code = u.passinglevel and s.BranchCode=b.Code   and  nvl(s.Status,0) = 0 and  nvl(s.Authorised,0) = 0 and UPPER(s.FileName) = N'" & pFileName.ToUpper & "' " & _
+                    "and t2.code = u.passinglevel and s.BranchCode=b.Code   and  " & GetIsNullForSQL() & "(s.Status,0) = 0 and  " & GetIsNullForSQL() & "(s.Authorised,0) = 0 and UPPER(s.FileName) = N'" & pFileName.ToUpper & "' " & _
                     "and b.branchGrade=t2.BranchGrade and u.Code=" & intSprId
             Return OpenDataTable(strSQL, "", True)
         Catch ex As Exception
