@@ -39,7 +39,7 @@ Public Class dStandingInstruction
                 strbranch = " and branchcode = " & lgBranchId
             End If
             If SiCode <> 0 Then
-                strbranch = strbranch & " and code = " & SiCode
+                strbranch = strbranch & " and StandingInstruction.code = " & SiCode
             End If
             Dim gssql As String
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
