@@ -58,7 +58,7 @@ Public Class dStopPayment
             Dim myQuery As String
 
             If IsNothing(sQuery) Then
-                myQuery = "Select " & dbHelper.GetFieldNames(TableName) & " from StopPayment Where Acno=" & AcNo & " AND UPPER(ChequeAlpha)='" & (ChequeAlpha).Trim.ToUpper.Replace("'", "''") & "' AND Pages=" & Pages
+                myQuery = "Select " & dbHelper.GetFieldNames(TableName) & " from StopPayment Where Acno=" & AcNo & " AND UPPER(ChequeAlpha)='" & (ChequeAlpha).Trim.ToUpper.Replace("'", "''") & "' AND ChequeNumber=" & ChequeNumber & " AND Pages=" & Pages
             Else
                 myQuery = sQuery
             End If
