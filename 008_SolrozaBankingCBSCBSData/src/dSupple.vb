@@ -409,7 +409,7 @@ Public Class dSupple
             Dim BrCdJ2 As String
             BrCd = "" : BrCdJ1 = "" : BrCdJ2 = ""
             If pBranchId > 0 And pBranchId <> 9999 Then
-                BrCd = " and d.transactioncode=" & pBranchId
+                BrCd = " and d.branchcode=" & pBranchId
                 BrCdJ1 = " and a2.branchcode=" & pBranchId
                 BrCdJ2 = " and branchcode=" & pBranchId
             End If
