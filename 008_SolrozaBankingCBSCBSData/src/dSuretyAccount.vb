@@ -30,9 +30,11 @@ Public Class dSuretyAccount
     Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Dim r As DataRow
+            Dim lastAuto As New Dictionary(Of Integer, Integer)
             For Each r In rs.Rows
                 If r.RowState = DataRowState.Added Then
-                    r.Item("auto") = GetNextSuretyAuto(r.Item("BranchCode"))
+                    Dim iBranch As Integer = CInt(r.Item("BranchCode"))
+                    r.Item("auto") = NextNumberInSave(lastAuto, iBranch, Function() GetNextSuretyAuto(iBranch))
                 End If
             Next
             Return UpdateDataTable(rs, True)
