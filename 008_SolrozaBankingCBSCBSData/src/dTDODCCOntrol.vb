@@ -59,9 +59,8 @@ Public Class dTDODCCOntrol
 			
 			Dim sSQL As String
 			If IsNothing(sQuery) Then
-				' The parameter is not upper-cased here, so it matches only when passed in upper
-				' case.
-				sSQL = "SELECT     AcType,CurrencyCode, Margin, BaseIntRate, MinIntRate, MaxIntRate, MinMargin, MaxMargin, ODOnOtherFD, " & "ODOnGovtSecurity, NoOfInstallments,  NextInstAfterMonths, InstType, FinalAdjustment, PrematureIntRate, " & "InstDateAsMatDate  FROM FDODControl where AcType=" & ACType & " and UPPER(CurrencyCode)='" & Replace(Currencycode, "'", "''") & "'"
+				' The parameter is upper-cased here as well, so it matches in any case.
+				sSQL = "SELECT     AcType,CurrencyCode, Margin, BaseIntRate, MinIntRate, MaxIntRate, MinMargin, MaxMargin, ODOnOtherFD, " & "ODOnGovtSecurity, NoOfInstallments,  NextInstAfterMonths, InstType, FinalAdjustment, PrematureIntRate, " & "InstDateAsMatDate  FROM FDODControl where AcType=" & ACType & " and UPPER(CurrencyCode)='" & Replace(UCase(Currencycode), "'", "''") & "'"
 			Else
 				' A supplied query replaces the built one, and ACType and Currencycode are then
 				' ignored.
