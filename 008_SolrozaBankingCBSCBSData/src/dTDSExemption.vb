@@ -61,11 +61,13 @@ Public Class dTDSExemption
 		Try
 			Dim lngMaxAuto As Object, rw As DataRow
 			lngMaxAuto = GetNextAutoNo(TableName)
-			' Every row gets a fresh number counting up from GetNextAutoNo, so three rows starting
-			' at 101 get 101, 102 and 103. Rows that already carry an auto are renumbered too.
+			' Every new row gets a fresh number counting up from GetNextAutoNo, so three new rows starting
+			' at 101 get 101, 102 and 103. Modified and deleted rows keep their auto.
 			For Each rw In rs.Rows
-				rw("auto") = lngMaxAuto
-				lngMaxAuto += 1
+				If rw.RowState = DataRowState.Added Then
+					rw("auto") = lngMaxAuto
+					lngMaxAuto += 1
+				End If
 			Next
 			Return UpdateDataTable(rs, True)
 		Catch ex As Exception
@@ -174,7 +176,7 @@ Public Class dTDSExemption
 					sSql = "Create Table " + tblNameForInterestCalc + " as " + _
 					"select m.acno,m.depositnumber,nvl(sum(m.amount),0) as intamount " & _
 					  " from monthlytransactions m, customer c, accounts a, depositmaster d  " & _
-					  "where m.acno=a.acno and a.customernumber=c.code and a.acno=d.acno  and nvl(m.status,0)=0 and m.authorised=1 " & _
+					  "where m.acno=a.acno and a.customernumber=c.code and a.acno=d.acno and m.depositnumber=d.depositnumber and nvl(m.status,0)=0 and m.authorised=1 " & _
 					  " and m.trndate between '" & GetDateStringForSQL(pFromReceiveDate, False) & "' and '" & _
 					  GetDateStringForSQL(pToReceiveDate, False) & "' " & _
 					  " and c.Code between " & pFromCustNo & " and " & pToCustNo & _
@@ -271,6 +273,7 @@ Public Class dTDSExemption
 			sSql = " Update customer Set ITCode=" & intITCode & _
 			 " where code=" & lngCustNo
 			ExecuteQuery(sSql, True, 180)
+			Return True
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "UpdateCustomerITCode", gModuleName, True)
 		End Try
