@@ -364,7 +364,7 @@ Public Class dTDSMaster
             End If
 
             If pBranchId <> 0 Then
-                strTemp = " and a.branchcode = " & pBranchId & " "
+                strTemp &= " and a.branchcode = " & pBranchId & " "
             End If
 
             SqlQuery = " Select auto,acno,depositnumber,trndate,tdsamount,U.Code as Operator " _
