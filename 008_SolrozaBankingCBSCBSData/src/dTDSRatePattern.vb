@@ -275,6 +275,7 @@ Public Class dInterestProjection
             strQry = strQry & " values (" & dblAcno & "," & intDepositNumber & "," & intBranchCode & ",'" & dtFromdate.ToString(SQLDATEFORMAT) & "','" & dtToDate.ToString(SQLDATEFORMAT) & "'," & decIntAmt & "," & decTDSAmt & "," & decDueInt & "," & decIntRate & ")"
 
             ExecuteQuery(strQry)
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertRecord", gModuleName)
