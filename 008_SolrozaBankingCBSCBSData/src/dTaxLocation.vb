@@ -31,7 +31,7 @@ Public Class dTaxLocation
             ' they already have.
             For Each r As DataRow In dt.Rows
                 If r.RowState = DataRowState.Added Then
-                    r.Item("Code") = GetNextCodeNo(TableName)
+                    r.Item("Code") = nextCode
                     nextCode += 1
                 End If
             Next
