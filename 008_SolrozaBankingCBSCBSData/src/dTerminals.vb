@@ -91,7 +91,9 @@ Public Class dTerminals
                 End Select
 
                 If blnFromPageLoad = False Then
-                    rs.Rows(0)("code") = NewTerminalNo
+                    If NewTerminalNo <> 0 Then
+                        rs.Rows(0)("code") = NewTerminalNo
+                    End If
                     rs.Rows(0)("Attached") = 1
                     rs.Rows(0)("BranchCode") = lngBranchCode
                     rs.Rows(0)("NodeAddress") = NodeId
@@ -163,10 +165,14 @@ Public Class dTerminals
                 .CommandType = CommandType.StoredProcedure
                 .CommandText = "CountTotalTerminals"
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                    OracleClient.OracleCommandBuilder.DeriveParameters(cmd)
                     .Parameters(0).Value = 0
                     .ExecuteNonQuery()
                     Return CType(.Parameters(0).Value, Short)
                 Else
+                    ' The return value, then the count the procedure hands back.
+                    .Parameters.Add(GetDBParameter(cmd, "@RETURN_VALUE", System.Data.DbType.Int32, 0, ParameterDirection.ReturnValue))
+                    .Parameters.Add(GetDBParameter(cmd, "@TotalTerminals", System.Data.DbType.Int16, 0, ParameterDirection.Output))
                     .Parameters(1).Value = 0
                     .ExecuteNonQuery()
                     Return CType(.Parameters(1).Value, Short)
