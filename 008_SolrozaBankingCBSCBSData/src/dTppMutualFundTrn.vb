@@ -32,7 +32,7 @@ Public Class dTPPMutualFundTrn
             End If
             Return OpenDataTable(strSQL, TableName, True)
         Catch ex As Exception
-            Return Nothing
+            Throw LANVOVEXError(ex, "GetRecordByTPPAuto", gModuleName, True)
         End Try
 
     End Function
@@ -43,6 +43,7 @@ Public Class dTPPMutualFundTrn
             For Each NewTableRow As DataRow In dt.Rows
                 If NewTableRow.RowState = DataRowState.Added Then
                     NewTableRow("Auto") = NextAuto
+                    NextAuto += 1
                 End If
             Next
             Return UpdateDataTable(dt, True)
