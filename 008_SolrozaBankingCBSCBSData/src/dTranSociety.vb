@@ -109,8 +109,8 @@ Public Class dTranSociety
                     strParticulars = strInsUpdArr(10)
 
                     sSQL &= "select nvl(max(autoid),0) + 1 into AutoId from TrnDividendDtl;"
-                    sSQL &= "Insert into TrnDividendDtl values(AutoId," & lngTdBatchNumber & "," & lngScrollId & "," & lnglimitId & "," & dblAmount
-                    sSQL &= ",'" & strResolutionno.Replace("'", "''") & "'," & dblRate & ",'" & DateValue & "'," & lngMemberAcno & "," & lngSocietyAcno & _
+                    sSQL &= "Insert into TrnDividendDtl values(AutoId," & lngTdBatchNumber & "," & lngScrollId & "," & lnglimitId & "," & dblAmount.ToString(Globalization.CultureInfo.InvariantCulture)
+                    sSQL &= ",'" & strResolutionno.Replace("'", "''") & "'," & dblRate.ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & DateValue & "'," & lngMemberAcno & "," & lngSocietyAcno & _
                                                    ",'" & strYear.Replace("'", "''") & "','" & strParticulars.Replace("'", "''") & "');"
                 Next
                 sSQL &= " End;"
@@ -131,8 +131,8 @@ Public Class dTranSociety
                     strParticulars = strInsUpdArr(10)
 
                     sSQL &= "select @AutoId = " & GetIsNullForSQL() & "(max(autoid),0)+1 from TrnDividendDtl;"
-                    sSQL &= "Insert into TrnDividendDtl values(@AutoId," & lngTdBatchNumber & "," & lngScrollId & "," & lnglimitId & "," & dblAmount
-                    sSQL &= ",'" & strResolutionno.Replace("'", "''") & "'," & dblRate & ",'" & DateValue & "'," & lngMemberAcno & "," & lngSocietyAcno & _
+                    sSQL &= "Insert into TrnDividendDtl values(@AutoId," & lngTdBatchNumber & "," & lngScrollId & "," & lnglimitId & "," & dblAmount.ToString(Globalization.CultureInfo.InvariantCulture)
+                    sSQL &= ",'" & strResolutionno.Replace("'", "''") & "'," & dblRate.ToString(Globalization.CultureInfo.InvariantCulture) & ",'" & DateValue & "'," & lngMemberAcno & "," & lngSocietyAcno & _
                                                    ",'" & strYear.Replace("'", "''") & "','" & strParticulars.Replace("'", "''") & "');"
                 Next
             End If
@@ -165,6 +165,7 @@ Public Class dTranSociety
     Public Function RollBackDailyEntry(ByVal tdBatchNo As Long, ByVal ScrollId As Long) As Boolean
         Try
             ExecuteQuery("update Dailytransactions set status=1 where ScrollId=" & ScrollId & " and TdBatchNumber=" & tdBatchNo)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RollBackDailyEntry", gModuleName, True)
         End Try
