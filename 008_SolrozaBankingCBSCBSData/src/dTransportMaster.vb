@@ -101,7 +101,7 @@ Public Class dTransportMaster
 			If DBType = DataBaseTypeEnum.SQLSERVER Then
 				' The left outer join keeps transporters whose operator has no users row. opr
 				' is then NULL.
-				sQuery = " Select code,transportname,City,b.Alphacode as opr" & _
+				sQuery = " Select transportmaster.code,transportname,City,b.Alphacode as opr" & _
 							" from transportmaster  left outer join users B " & _
 							" on  transportmaster.operator = b.code" & _
 							" Where (status is null or IsNull(status,0)=0)"
