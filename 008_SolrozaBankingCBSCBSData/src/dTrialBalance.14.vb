@@ -270,7 +270,7 @@ Partial Public Class dTrialBalance
                                                 ' straight from the branch table, with no date
                                                 ' filter.
                                                 GLStrName = "select bg.branchcode,br.name," & GetIsNullForSQL() & "(bg.closingbalance,0) as rbal" & _
-                                                " from branchglpl bg,branchmaster br where bg.branchcode=br.code" & _
+                                                " from " & descr & " bg,branchmaster br where bg.branchcode=br.code" & _
                                                 " and bg.acno=" & drAccount("Acno") & " order by bg.branchcode"
                                             Else
                                                 ' For other dates each branch balance comes from the
