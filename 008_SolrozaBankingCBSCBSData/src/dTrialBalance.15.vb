@@ -93,7 +93,7 @@ Partial Public Class dTrialBalance
 
             ' pDate is a Date, so IsDate is always true. This branch covers pDate equal to the
             ' working date and reads live balances from GLPL or BranchGLPL.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = vrDate) And Not IsDBNull(vrDate) Then
+            If Not IsDate(pDate) OrElse (Not IsDBNull(vrDate) AndAlso IsDate(pDate) AndAlso pDate = vrDate) Then
                 'for today's date
                 Dim strSql As String
                 If IsNothing(pBranchCode) Then
@@ -170,7 +170,7 @@ Partial Public Class dTrialBalance
 
             ' Other dates take closing and opening balances from Balances rows with trndate equal
             ' to pDate.
-            If (IsDate(pDate)) And (IsDBNull(vrDate) Or pDate <> vrDate) Then
+            If (IsDate(pDate)) And (IsDBNull(vrDate) OrElse pDate <> vrDate) Then
                 'for other than today's date
                 Dim strSql As String
                 If IsNothing(pBranchCode) Then
@@ -292,7 +292,7 @@ Partial Public Class dTrialBalance
                     strTable = "currency"
                     ' Past dates take their rates from currencyhistory for pDate; the working date
                     ' uses the current currency table.
-                    If pDate <> CDate(vrDate) Then
+                    If IsDBNull(vrDate) OrElse pDate <> CDate(vrDate) Then
                         strTable = "currencyhistory"
                         strCCYTableCondition = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -305,7 +305,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery(strSql, False, 180)
 
                     strCCYTableCondition = ""
-                    If pDate <> CDate(vrDate) Then
+                    If IsDBNull(vrDate) OrElse pDate <> CDate(vrDate) Then
                         strCCYTableCondition = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
                     ' A null console rate counts as 1 and leaves the values unchanged. If no row
@@ -319,7 +319,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery(strSql, False, 180)
                 Else
                     strTable = "currency"
-                    If pDate <> CDate(vrDate) Then
+                    If IsDBNull(vrDate) OrElse pDate <> CDate(vrDate) Then
                         ' Past-date rates are copied into #TPLCCY123 and are used only when that
                         ' insert reports rows. Otherwise the current currency table supplies both
                         ' passes.
