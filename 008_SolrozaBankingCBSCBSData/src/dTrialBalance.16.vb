@@ -79,7 +79,7 @@ Partial Public Class dTrialBalance
             ' including pending clearing. Any other date takes the Balances path further down. If
             ' the bank parameters gave no working date, vTmpDate is DBNull and only that later
             ' path runs.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = vTmpDate And Not IsDBNull(vTmpDate)) Then
+            If Not IsDate(pDate) OrElse (IsDate(pDate) AndAlso Not IsDBNull(vTmpDate) AndAlso pDate = vTmpDate) Then
                 '-> Generating Trial Balance Data
                 If IsNothing(pBranchCode) Then
                     vrStr = "GLPL"
@@ -141,7 +141,7 @@ Partial Public Class dTrialBalance
 
             'Generates data from Branches only if it is passed a Date and it is not Working Date
             'Generating Trial Balance Data
-            If IsDate(pDate) And (IsDBNull(vTmpDate) Or pDate <> vTmpDate) Then
+            If IsDate(pDate) AndAlso (IsDBNull(vTmpDate) OrElse pDate <> vTmpDate) Then
                 If IsNothing(pBranchCode) Then
                     If DBType = DataBaseTypeEnum.Oracle Then
                         strQuery = "Create Table " & strTableName & " AS " & _
@@ -259,7 +259,7 @@ Partial Public Class dTrialBalance
                     vCCY = "currency"
                     ' Away from the working date, rates are taken from currencyhistory for that
                     ' exact date instead of the current currency table.
-                    If pDate <> CDate(vTmpDate) Then
+                    If IsDBNull(vTmpDate) OrElse pDate <> CDate(vTmpDate) Then
                         vCCY = "currencyhistory"
                         strTableToUse = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -277,7 +277,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery(strQuery, False, 180)
 
                     Dim vrwhere As String = ""
-                    If pDate <> CDate(vTmpDate) Then vrwhere = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
+                    If IsDBNull(vTmpDate) OrElse pDate <> CDate(vTmpDate) Then vrwhere = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
 
                     ' Oracle rounds to 4 decimals at each of the two steps, so results can differ
                     ' slightly from the SQL Server branch, which does not round.
@@ -292,7 +292,7 @@ Partial Public Class dTrialBalance
                     vCCY = "currency"
                     ' The dated copy is used only if it returned rows. With no history for that
                     ' date, the current currency table is used instead.
-                    If pDate <> CDate(vTmpDate) Then
+                    If IsDBNull(vTmpDate) OrElse pDate <> CDate(vTmpDate) Then
                         strQuery = "select code,isnull(notrate,0) as notrate into #TPLCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         If ExecuteQuery(strQuery, False, 180) > 0 Then vCCY = "#TPLCCY123"
                     End If
