@@ -42,7 +42,7 @@ Partial Public Class dTrialBalance
                 strQuery = " Insert into  " & strMainTable & " (AcNo1,Particulars1,MainTotal1,SrNo) values( " & pdblCurrAdjAcNo & " , 'Adjustment for Difference in Currency'  , " & (dblCurrCredit - dblCurrDebit) & "," & lngSrNo & ") "
                 ExecuteQuery(strQuery, False, 180)
             ElseIf dblCurrCredit < dblCurrDebit Then
-                strQuery = " Insert into " & strMainTable & " (AcNo,Particulars,MainTotal,SrNo) values( " & pdblCurrAdjAcNo & " , 'Adjustment for Difference in Currency'  , " & (dblCurrCredit - dblCurrDebit) & "," & lngSrNo & ") "
+                strQuery = " Insert into " & strMainTable & " (AcNo,Particulars,MainTotal,SrNo) values( " & pdblCurrAdjAcNo & " , 'Adjustment for Difference in Currency'  , " & (dblCurrDebit - dblCurrCredit) & "," & lngSrNo & ") "
                 ExecuteQuery(strQuery, False, 180)
             End If
         Catch ex As Exception
@@ -167,10 +167,10 @@ Partial Public Class dTrialBalance
                 blnIsCurrWorkDate = True
             End If
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                ' The name carries the time down to the second on the 12-hour clock (hh), so it
-                ' can repeat. On Oracle it is an ordinary table, not a # temp table, and the drop
-                ' in Finally is what frees the name for a later run.
-                strTempTable = "PL" & Now.ToString("ddMMyyhhmmss")
+                ' The name carries a random suffix, so separate runs do not share it. On Oracle it
+                ' is an ordinary table, not a # temp table, and the drop in Finally removes it
+                ' after the run.
+                strTempTable = "PL" & Guid.NewGuid().ToString("N").Substring(0, 26)
             Else
                 strTempTable = "#PL" & Now.ToString("ddMMyyhhmmss")
             End If
@@ -404,6 +404,8 @@ Partial Public Class dTrialBalance
                         ' History rates for pDate are copied first and used only if at least one
                         ' row came back. Otherwise the current currency table is used, so a day
                         ' with no history rows still gets restated.
+                        ' A # table lives in tempdb, where DropTableExist's sysobjects look-up does not see it.
+                        ExecuteQuery("if object_id('tempdb..#TPLCCY123') is not null drop table #TPLCCY123", False, 180)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TPLCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         If ExecuteQuery(strQuery, False, 180) > 0 Then
                             strCurrTbl = "#TPLCCY123"
