@@ -116,7 +116,7 @@ Partial Public Class dTrialBalance
             ' reads current balances, including pending clearing on the whole-bank path. The next
             ' block handles any other date, or a missing working date, and reads the Balances
             ' snapshot for pDate.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = wrkdate And Not IsDBNull(wrkdate)) Then
+            If Not IsDate(pDate) OrElse (IsDate(pDate) AndAlso Not IsDBNull(wrkdate) AndAlso pDate = wrkdate) Then
                 If IsNothing(pBranchCode) Then
                     strTable = "GLPL"
                     ' When blnBalanceBeforePLInit is set, a table named GLPL followed by the
@@ -214,7 +214,7 @@ Partial Public Class dTrialBalance
 
             ' When wrkdate is DBNull this block always runs, because the first block needs a
             ' non-null working date.
-            If IsDate(pDate) And (IsDBNull(wrkdate) Or pDate <> wrkdate) Then
+            If IsDate(pDate) AndAlso (IsDBNull(wrkdate) OrElse pDate <> wrkdate) Then
 
                 If IsNothing(pBranchCode) Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -361,7 +361,7 @@ Partial Public Class dTrialBalance
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     Dim whcls As String = ""
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         strAppcTable = "currencyhistory"
                         whcls = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -375,7 +375,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery(strQuery, False, 180)
 
                     whcls = ""
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         whcls = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
 
@@ -388,7 +388,7 @@ Partial Public Class dTrialBalance
 
                     intResult = 0
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         ' Rates for a past date are copied into #TCCY123. The copy replaces the
                         ' current currency table only when it reports rows; otherwise today's
                         ' rates are used.
@@ -419,7 +419,7 @@ Partial Public Class dTrialBalance
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     Dim whcls As String = ""
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         strAppcTable = "currencyhistory"
                         whcls = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -429,7 +429,7 @@ Partial Public Class dTrialBalance
                          " accounts a, (select code,nvl(notrate,0) as notrate from " & strAppcTable & whcls & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     ExecuteQuery(strQuery, False, 180)
                     whcls = ""
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         whcls = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
                     strQuery = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strAppcTable & " where UPPER(code) = '" & pConsoleCurrency.ToUpper.Replace("'", "''") & "'" & whcls & "),4), " & _
@@ -439,7 +439,7 @@ Partial Public Class dTrialBalance
                 Else
                     intResult = 0
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
@@ -466,7 +466,7 @@ Partial Public Class dTrialBalance
                 'Our new addition of SrNo in search
 
                 ExecuteQuery(strQuery, False, 180)
-                strQuery = "Create Table " & strDumyTableName & " as Select Balancesheettype as btype, Sum(rbal) as subgrptotal, subgroup as Descr, subgroupauto as Code from " & strMainTable & " group by Balancesheettype,SubGroupAuto,subgroup"
+uptablOra:      strQuery = "Create Table " & strDumyTableName & " as Select Balancesheettype as btype, Sum(rbal) as subgrptotal, subgroup as Descr, subgroupauto as Code from " & strMainTable & " group by Balancesheettype,SubGroupAuto,subgroup"
                 ExecuteQuery(strQuery, False, 180)
                 strQuery = "Update " & strMainTable & " set Subgrouptotal = (select subgrptotal from " & strDumyTableName & " where Code = SubGroupAuto) where SubGroupAuto in (select Code from " & strDumyTableName & " where Code = SubGroupAuto)"
                 ExecuteQuery(strQuery, False, 180)
@@ -484,7 +484,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery("Drop table " & strDumyTableName, False, 180)
                     ExecuteQuery("Drop table " & strDumyTableName1, False, 180)
                     blnFlag = True
-                    GoTo uptabl
+                    GoTo uptablOra
                 End If
 
                 ExecuteQuery("Update " & strMainTable & " set subgrouptotal = 0, grouptotal = 0", False, 180)
@@ -522,7 +522,7 @@ Partial Public Class dTrialBalance
                         If ri("rbal") < 0 Then
                             dblAmount = ri("rbal") + ri("pclg")
                             If ri("ContraAcno") > 0 Then
-                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount & " where acno=" & ri("ContraAcno"), False, 180)
+                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & ri("ContraAcno"), False, 180)
                                 dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=0 where acno=" & ri("Acno"), False, 180)
                             End If
                         End If
@@ -531,7 +531,7 @@ Partial Public Class dTrialBalance
                         If ri("rbal") > 0 Then
                             dblAmount = ri("rbal") + ri("pclg")
                             If ri("ContraAcno") > 0 Then
-                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount & " where acno=" & ri("ContraAcno"), False, 180)
+                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & ri("ContraAcno"), False, 180)
                                 dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=0 where acno=" & ri("Acno"), False, 180)
                             End If
                         End If
