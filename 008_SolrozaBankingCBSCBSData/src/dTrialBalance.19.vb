@@ -415,7 +415,7 @@ Partial Public Class dTrialBalance
                     ' updates below treat null as 0.
                     Call ExecuteQuery("alter table " & strTableName & " Add opBal Number(19,4)", False, 180)
                     Call ExecuteQuery("Update " & strTableName & " set opBal = nvl((select b.openingbalance from balances b where b.Branchcode=" & _
-                                         strTableName & ".Branchcode and b.Acno=" & strTableName & ".acno and b.trndate=(select Min(b2.trndate) from balances b2 where b2.branchcode=b.branchcode and b2.acno=b.acno and b2.trndate>=b.TrnDate >= '" & GetDateStringForSQL(pStartDate, False) & "')),(select nvl(a.openingbalance,0) from accounts a where a.acno=" & strTableName & ".Acno)) where actype=2", False, 180)
+                                         strTableName & ".Branchcode and b.Acno=" & strTableName & ".acno and b.trndate=(select Min(b2.trndate) from balances b2 where b2.branchcode=b.branchcode and b2.acno=b.acno and b2.trndate >= '" & GetDateStringForSQL(pStartDate, False) & "')),(select nvl(a.openingbalance,0) from accounts a where a.acno=" & strTableName & ".Acno)) where actype=2", False, 180)
                     Call ExecuteQuery("Create Table " & strDumyTableName & " as " & _
                                        "Select a.CurrencyCode,SUM(a.opBal) as opbal,c.GLAcNoForRangeTB  from " & strTableName & " a,Currency c " & _
                                        " where a.Actype = 2 And a.currencycode = c.code  and c.GLAcNoForRangeTB is not null" & _
@@ -534,7 +534,7 @@ Partial Public Class dTrialBalance
             If blnLocalLanguage Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     strSQL = "update " & strTableName & " t set Name= (select NameLocal from  GLPL where acno = t.acno) " & _
-                    "where t.acno in   (select t.acno  from " & strTableName & " t, GLPL g  where t.acno = g.acno and g.NameLocal is not null and trim(NameLocal) <> '' ) "
+                    "where t.acno in   (select t.acno  from " & strTableName & " t, GLPL g  where t.acno = g.acno and g.NameLocal is not null and trim(NameLocal) is not null ) "
                     ExecuteQuery(strSQL, False, 180)
                 Else
                     strSQL = "update " & strTableName & " set Name = g.NameLocal from " & strTableName & " t, GLPL g where t.acno = g.acno and g.NameLocal is not null and ltrim(rtrim(NameLocal)) <> '' "
