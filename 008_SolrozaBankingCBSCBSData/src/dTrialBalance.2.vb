@@ -84,7 +84,7 @@ Partial Public Class dTrialBalance
 
             ' On the working date the whole bank reads live GL balances including pending
             ' clearing. A branch reads BranchGLPL closing balances with pclg set to zero.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = dtWorkingDate And Not IsDBNull(dtWorkingDate)) Then
+            If Not IsDate(pDate) OrElse (IsDate(pDate) AndAlso Not IsDBNull(dtWorkingDate) AndAlso pDate = dtWorkingDate) Then
                 If IsNothing(pBranchCode) Then
                     strGLTable = "GLPL"
                     'for Period Transfer - Make Year wise GLTables
@@ -159,7 +159,7 @@ Partial Public Class dTrialBalance
             ' Balances rows for that date, so pclg is set to zero here. pDate is declared as Date,
             ' so IsDate(pDate) is always True, and only the comparison with the working date
             ' chooses between this block and the one above.
-            If (IsDate(pDate) And (IsDBNull(dtWorkingDate) Or pDate <> dtWorkingDate)) Then
+            If (IsDate(pDate) AndAlso (IsDBNull(dtWorkingDate) OrElse pDate <> dtWorkingDate)) Then
                 If IsNothing(pBranchCode) Then
 
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then    '-- [21/07/2018]
@@ -317,7 +317,7 @@ Partial Public Class dTrialBalance
                     strTemp = ""
                     strAsOnDateTable = "currency"
 
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         strAsOnDateTable = "currencyhistory"
                         strTemp = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -334,7 +334,7 @@ Partial Public Class dTrialBalance
                     lngRows = ExecuteQuery(strSQLCom, False, 180)
 
                     strTemp = ""
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         strTemp = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
 
@@ -348,7 +348,7 @@ Partial Public Class dTrialBalance
                 Else         '-- IF SQL'
                     strAsOnDateTable = "currency"
                     lngGLRows = 0
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         ' On SQL Server the rates for pDate go into #TCCY123, which is used only
                         ' when at least one row was copied. Otherwise the current currency table
                         ' is used. Unlike on SQL Server, Oracle does not fall back to the current
@@ -374,7 +374,7 @@ Partial Public Class dTrialBalance
                     strTemp = ""
                     strAsOnDateTable = "currency"
 
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         strAsOnDateTable = "currencyhistory"
                         strTemp = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -389,7 +389,7 @@ Partial Public Class dTrialBalance
 
                     strTemp = ""
 
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         strTemp = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
 
@@ -401,7 +401,7 @@ Partial Public Class dTrialBalance
                 Else         '-- IF SQL'
                     strAsOnDateTable = "currency"
                     lngGLRows = 0
-                    If pDate <> CDate(dtWorkingDate) Then
+                    If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
                         strSQLCom = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngGLRows = ExecuteQuery(strSQLCom, False, 180)
                         If lngGLRows > 0 Then
