@@ -187,7 +187,7 @@ Partial Public Class dTrialBalance
                 If Not blnForPL And Val(objRow("BalanceSheetType").ToString) = EnumClass.GLBalanceSheetType.LiabilityOrIncome OrElse _
                     blnForPL And Val(objRow("BalanceSheetType").ToString) = EnumClass.GLBalanceSheetType.AssetOrExpense Then
                     If IIf(IsDBNull(objRow("rbal")), 0, objRow("rbal")) < 0 Then ' Liability type Acno // for Income-Expenses >0
-                        decnetAmt = objRow("rbal") + objRow("pclg")
+                        decnetAmt = objRow("rbal") + IIf(IsDBNull(objRow("pclg")), 0, objRow("pclg"))
                         If objRow("ContraAcno") > 0 Then
                             lngRetVal = ExecuteQuery("update " & Me.strTableName & " set rbal=" & decnetAmt & " where acno=" & objRow("ContraAcno"), False, 180)
                             lngRetVal = ExecuteQuery("update " & Me.strTableName & " set rbal=0 where acno=" & objRow("Acno"), False, 180)
@@ -195,7 +195,7 @@ Partial Public Class dTrialBalance
                     End If
                 Else
                    If IIf(IsDBNull(objRow("rbal")), 0, objRow("rbal")) > 0 Then
-                        decnetAmt = objRow("rbal") + objRow("pclg")
+                        decnetAmt = objRow("rbal") + IIf(IsDBNull(objRow("pclg")), 0, objRow("pclg"))
                         If objRow("ContraAcno") > 0 Then
                             lngRetVal = ExecuteQuery("update " & Me.strTableName & " set rbal=" & decnetAmt & " where acno=" & objRow("ContraAcno"), False, 180)
                             lngRetVal = ExecuteQuery("update " & Me.strTableName & " set rbal=0 where acno=" & objRow("Acno"), False, 180)
