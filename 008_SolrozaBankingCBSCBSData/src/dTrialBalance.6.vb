@@ -99,7 +99,7 @@ Partial Public Class dTrialBalance
                         End If
                         ' Closing balances are summed with their sign flipped, restricted to
                         ' child branches of pBranchCode in this group.
-                        rsTemp1 = OpenDataTable("select " & GetIsNullForSQL() & "(sum(" & GetIsNullForSQL() & "(b.closingbalance,0) * -1),0) from " & strBranchGLPLName & " b,branchmaster br, BalanceSheetSubGroupMst bsg, GLPL G2 where G2.AcNo = b.acno and G2.subgroupauto = bsg.auto and b.branchcode=br.code and br.parentbranch=" & pBranchCode & " and bsg.groupid = " & drGroup(0), strBranchGLPLName, False)
+                        rsTemp1 = OpenDataTable("select sum(" & GetIsNullForSQL() & "(b.closingbalance,0) * -1) from " & strBranchGLPLName & " b,branchmaster br, BalanceSheetSubGroupMst bsg, GLPL G2 where G2.AcNo = b.acno and G2.subgroupauto = bsg.auto and b.branchcode=br.code and br.parentbranch=" & pBranchCode & " and bsg.groupid = " & drGroup(0), strBranchGLPLName, False)
                         If rsTemp1.Rows.Count > 0 Then
                             If Not IsDBNull(rsTemp1.Rows(0)(0)) Then
                                 blnSubgroupExists = True
@@ -576,7 +576,7 @@ Partial Public Class dTrialBalance
                     If blnCompressed = False AndAlso bTrialBalForAllBranches = False AndAlso (intAcCntr = 1 Or intCntr = 1) Then
                         ' Bank nature 11 keeps every heading line.
                         If vBankNature <> 11 Then
-                            If intAcCntr = 1 Then
+                            If intAcCntr = 1 AndAlso intCntr = 1 Then
                                 'Delete the subgroup heading line
                                 If iSubHeadingSrno >= 0 Then
                                     ' Deletes only when exactly one row has that srno. Deleted
