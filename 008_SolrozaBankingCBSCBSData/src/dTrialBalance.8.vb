@@ -359,6 +359,7 @@ Partial Public Class dTrialBalance
                                                     ' extension-counter account. blnSlProcessed then
                                                     ' allows the total row below.
                                                     If bInclExtensionCounter = True And blnAcProcessed = False Then
+                                                        cr = retAcrow("Acno") - 9999001000000.0
                                                         retnewrow = tblTemp.NewRow
                                                         rowCount = rowCount + 1
                                                         retnewrow("Srno") = rowCount
