@@ -139,7 +139,7 @@ Partial Public Class dTrialBalance
                         BalcodeTable.Clear()
                         BalcodeTable.Dispose()
                     End If
-                    StrSql = "select " & GetIsNullForSQL() & "(sum(" & GetIsNullForSQL() & "(b.closingbalance,0) * -1),0) from " & tglplTblName & " b,branchmaster br, BalanceSheetSubGroupMst bsg, GLPL G2 where G2.AcNo = b.acno and G2.subgroupauto = bsg.auto and b.branchcode=br.code and br.parentbranch=" & pBranchCode & " and bsg.groupid = " & drBalGroupCode(0)
+                    StrSql = "select sum(" & GetIsNullForSQL() & "(b.closingbalance,0) * -1) from " & tglplTblName & " b,branchmaster br, BalanceSheetSubGroupMst bsg, GLPL G2 where G2.AcNo = b.acno and G2.subgroupauto = bsg.auto and b.branchcode=br.code and br.parentbranch=" & pBranchCode & " and bsg.groupid = " & drBalGroupCode(0)
                     BalcodeTable = OpenDataTable(StrSql, tglplTblName, False)
                     If BalcodeTable.Rows.Count > 0 Then
                         If IsDBNull(BalcodeTable.Rows(0).Item(0)) = False Then
