@@ -27,10 +27,13 @@ Public Class dTrnAudit
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim r As DataRow
+        Dim nextAuto As Integer = 0
         Try
             For Each r In rs.Rows
                 If r.RowState = DataRowState.Added Then
-                    r("Auto") = GetMaxAuto()
+                    If nextAuto = 0 Then nextAuto = GetMaxAuto()
+                    r("Auto") = nextAuto
+                    nextAuto = nextAuto + 1
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
@@ -283,6 +286,9 @@ Public Class dTrnAudit
                 DirectCast(objPrinter.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = pblBankName & " " & pblBranchName & " " & pblCityName
                 DirectCast(objPrinter.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = userid & " / " & terminalid
 
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return objPrinter.m_Report
