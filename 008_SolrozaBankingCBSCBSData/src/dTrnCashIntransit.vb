@@ -260,7 +260,7 @@ Public Class dTrnCashInTransit : Inherits DataCommon
             ' The new Auto is max(auto)+1 worked out inside the same batch, so the first alert
             ' gets 1. The values are positional and must follow the table's column order.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                sSQL = "declare Auto int; begin "
+                sSQL = "declare Auto int; begin lock table CashInTransitAlert in exclusive mode; "
                 sSQL = sSQL & " select nvl(max(auto),0) + 1 into Auto from CashInTransitAlert; "
                 sSQL = sSQL & "insert into CashInTransitAlert values(Auto," & branchCode & "," & acno & _
                         "," & trnType & "," & cashInAmt & "," & transactionLimit & "," & insuranceLimit & ","
@@ -268,14 +268,14 @@ Public Class dTrnCashInTransit : Inherits DataCommon
                 sSQL = sSQL & excessCashInAmt & ",sysdate," & opr & ",'" & Replace(currency, "'", "''") & "'," & cashierTranScrollId & "," & _
                         dailyAuto & ",'" & GetDateStringForSQL(mWorkingDate, False) & "' ); end;"
             Else
-                sSQL = "declare @Auto as bigint;"
-                sSQL = sSQL & " select @Auto=isnull(max(auto),0) + 1 from CashInTransitAlert; "
+                sSQL = "declare @Auto as bigint; begin tran;"
+                sSQL = sSQL & " select @Auto=isnull(max(auto),0) + 1 from CashInTransitAlert with (tablockx, holdlock); "
                 sSQL = sSQL & "insert into CashInTransitAlert values(@Auto," & branchCode & "," & acno & _
                         "," & trnType & "," & cashInAmt & "," & transactionLimit & "," & insuranceLimit & ","
                 ' This branch stamps the row with the application machine's clock rather than the
                 ' database server's.
-                sSQL = sSQL & excessCashInAmt & ",'" & Date.Now.ToString("MM/dd/yyyy hh:mm:ss") & "'," & opr & ",'" & Replace(currency, "'", "''") & "'," & cashierTranScrollId & "," & _
-                        dailyAuto & ",'" & GetDateStringForSQL(mWorkingDate, False) & "' )"
+                sSQL = sSQL & excessCashInAmt & ",'" & Date.Now.ToString("MM/dd/yyyy HH:mm:ss") & "'," & opr & ",'" & Replace(currency, "'", "''") & "'," & cashierTranScrollId & "," & _
+                        dailyAuto & ",'" & GetDateStringForSQL(mWorkingDate, False) & "' ); commit tran;"
             End If
 
             ' Returns True only when ExecuteQuery reports more than zero rows.
