@@ -36,12 +36,13 @@ Public Class dTrnClearingAscii
     Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Dim blnSaved As Boolean
         Dim rsRows As DataRow
+        Dim dictNextSrNo As New System.Collections.Generic.Dictionary(Of String, Integer)
         Try
             ' Only added rows are numbered, within their own branch and batch. Rows already
             ' stored keep their BatchSrNo.
             For Each rsRows In rs.Rows
                 If rsRows.RowState = DataRowState.Added Then
-                    rsRows("BatchSrNo") = GetNextBatchSrNo(CInt(rsRows("BranchCode")), CInt(rsRows("BatchID")))
+                    rsRows("BatchSrNo") = NextNumberInSave(dictNextSrNo, CInt(rsRows("BranchCode")) & "|" & CInt(rsRows("BatchID")), Function() GetNextBatchSrNo(CInt(rsRows("BranchCode")), CInt(rsRows("BatchID"))))
                 End If
             Next
             blnSaved = UpdateDataTable(rs, True)
