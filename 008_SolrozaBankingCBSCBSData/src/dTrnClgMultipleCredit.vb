@@ -37,13 +37,14 @@ Public Class dTrnClgMultipleCredit
         Dim sBranchCode As Integer
         Dim rsRows As DataRow
         Dim blnok As Boolean
+        Dim dicNextCredit As New System.Collections.Generic.Dictionary(Of String, Integer)
         Try
             For Each rsRows In rs.Rows
                 ' CreditID restarts for each clearing entry. It is taken from the Auto,
                 ' TrnDate and BranchCode of the row being added.
                 If rsRows.RowState = DataRowState.Added Then
                     sClgBatchId = CInt(rsRows("Auto")) : sTrnDate = rsRows("TrnDate") : sBranchCode = CInt(rsRows("BranchCode"))
-                    rsRows("CreditID") = GetNextCreditSrNo(sClgBatchId, sBranchCode, CDate(sTrnDate))
+                    rsRows("CreditID") = NextNumberInSave(dicNextCredit, sClgBatchId & "|" & sBranchCode & "|" & GetDateStringForSQL(CDate(sTrnDate), False), Function() GetNextCreditSrNo(sClgBatchId, sBranchCode, CDate(sTrnDate)))
                 End If
             Next
             blnok = UpdateDataTable(rs, True)
