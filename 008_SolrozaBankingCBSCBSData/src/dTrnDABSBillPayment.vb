@@ -40,6 +40,7 @@ Public Class dTrnDABSBillPayment
 			' literals. Numbers and dates are appended as they format.
 			strQuery = strQuery & "values (SEQ_TrnDABSBillPayment.NextVal," & Me.UniqueID & ",'" & Me.TrnDate.ToString(SQLDATEFORMAT) & "'," & Me.TDBatchNumber & "," & ScrollID & "," & Me.DebitAcNo & "," & Me.CreditAcno & "," & Me.Amount & ",'" & Replace(Me.Particulars, "'", "''") & "','" & Replace(Me.PaymentRefNo, "'", "''") & "','" & Replace(Me.CustomerName, "'", "''") & "','" & Replace(Me.Opr, "'", "''") & "','" & Me.EntryTime.ToString(SQLDATEFORMAT) & "' )"
 			ExecuteQuery(strQuery, pConnObj, pTransObj)
+			Return True
 		Catch ex As Exception
 			LANVOVEXError(ex, "InsertUpdate", "dtransaction.TrnDABSBillPayment")
 		End Try
@@ -69,6 +70,7 @@ Public Class dTrnDABSBillPayment
 
 		Catch ex As Exception
 			LANVOVEXError(ex, "IsUniqueIdExist", "dtransaction.TrnDABSBillPayment")
+			Throw
 		End Try
 
 	End Function
@@ -99,6 +101,7 @@ Public Class dTrnDABSBillPayment
 			End If
 		Catch ex As Exception
 			LANVOVEXError(ex, "IsRefNoAmountExist", "dtransaction.TrnDABSBillPayment")
+			Throw
 		End Try
 	End Function
 
