@@ -61,7 +61,7 @@ Public Class dTrnFinInc
 			sbQuery.Append(",")
 			sbQuery.Append(ScrollId.ToString)
 			sbQuery.Append(",")
-			sbQuery.Append(Amount.ToString)
+			sbQuery.Append(Amount.ToString(System.Globalization.CultureInfo.InvariantCulture))
 			sbQuery.Append(",")
 			sbQuery.Append(OrgCRDR.ToString)
 			sbQuery.Append(",")
@@ -75,9 +75,10 @@ Public Class dTrnFinInc
 			sQuery = sbQuery.ToString
 
 			ExecuteQuery(sQuery, pConnObj, pTransObj)
+			Return True
 
 		Catch ex As Exception
-			LANVOVEXError(ex, "InsertUpdate", "dtransaction.dTrnFinInc")
+			Throw LANVOVEXError(ex, "InsertUpdate", "dtransaction.dTrnFinInc")
 		Finally
 			sbQuery = Nothing
 			sQuery = ""
@@ -156,7 +157,7 @@ Public Class dTrnFinInc
 				Return False
 			End If
 		Catch ex As Exception
-			LANVOVEXError(ex, "IsUTNDuplicate", gModuleName)
+			Throw LANVOVEXError(ex, "IsUTNDuplicate", gModuleName)
 		Finally
 
 		End Try
