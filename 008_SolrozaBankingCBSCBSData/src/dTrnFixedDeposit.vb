@@ -56,10 +56,10 @@ Public Class dTrnFixedDeposit
                 " from TRNFIXEDDEPOSIT where acno = " & pdblAcNo & _
                 " and DepositNumber = " & pDepNo
 
-            ' In SQL a comparison with NULL is not true. So rows where Authorised,
-            ' ExtensionAuthorised or ConvAuthorised is NULL are left out by this condition
-            ' too.
-            sQuery = sQuery & " and (authorised not in(1,9) and ExtensionAuthorised <> 1 and ConvAuthorised <> 1) "
+            ' In SQL a comparison with NULL is not true. So NULL in Authorised,
+            ' ExtensionAuthorised or ConvAuthorised is read as 0, and such rows are kept by
+            ' this condition.
+            sQuery = sQuery & " and (" & GetIsNullForSQL() & "(authorised,0) not in(1,9) and " & GetIsNullForSQL() & "(ExtensionAuthorised,0) <> 1 and " & GetIsNullForSQL() & "(ConvAuthorised,0) <> 1) "
             GetRecordByAcNoDepNo = OpenDataTable(sQuery, TableName, True)
 
         Catch excep As Exception
