@@ -29,6 +29,7 @@ Public Class dTrnForwardClgMultipleCredit
 #Region "InsertUpdateRecord"
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
+            Dim assignedIds As New System.Collections.Generic.Dictionary(Of String, Integer)
             For Each dr As DataRow In rs.Rows
                 If dr.RowState = DataRowState.Added Then
                     Dim ClgAuto As Integer = CInt(dr("Auto"))
@@ -36,7 +37,7 @@ Public Class dTrnForwardClgMultipleCredit
                     Dim BranchId As Integer = CInt(dr("BranchCode"))
                     ' Only rows in Added state get a CreditID, so rows already saved keep their
                     ' number.
-                    dr("CreditID") = GetNextCreditSrNo(ClgAuto, BranchId, CDate(TrnDate))
+                    dr("CreditID") = NextNumberInSave(assignedIds, ClgAuto & "|" & BranchId & "|" & CDate(TrnDate).ToString("yyyyMMdd"), Function() GetNextCreditSrNo(ClgAuto, BranchId, CDate(TrnDate)))
                 End If
             Next
         Catch ex As Exception
