@@ -250,9 +250,9 @@ Public Class dTrnIBPayments
             " From GPRSCreditCardTrn where Auto=-1"
 
             rsCommon = OpenDataTable(nSQLString, pConnObj, pTransObj, "GPRSCreditCardTrn")
-            ' The maximum is read through the caller's transaction. The new key is this value plus
-            ' one.
-            lMaxAuto = ExecuteScalar("select Max(Auto) from GPRSCreditCardTrn", pConnObj, pTransObj)
+            ' The maximum is read through the caller's transaction; on SQL Server the hints hold the
+            ' table's range lock until commit or rollback. The new key is this value plus one.
+            lMaxAuto = ExecuteScalar("select Max(Auto) from GPRSCreditCardTrn" & IIf(DBType = EnumClass.DataBaseTypeEnum.SQLSERVER, " with (updlock, holdlock)", ""), pConnObj, pTransObj)
 
             nDataRow = rsCommon.NewRow()
             ' Concatenating with "" turns a Null maximum (an empty table) into "", and Val gives
