@@ -138,7 +138,7 @@ Public Class dTrnLoanDetails
         Try
             strsql = String.Empty
             strsql = " UPDATE TrnLoanDetails SET AppraisalCharges=" & pApprAmt & ", RiskFundAmount=" & pRiskAmt & _
-                    "WHERE TrnDate='" & GetDateStringForSQL(vrTrnDate, False) & "' AND DailyAuto=" & lgDailyAuto & " AND BranchCode=" & lgBranchId
+                    " WHERE TrnDate='" & GetDateStringForSQL(vrTrnDate, False) & "' AND DailyAuto=" & lgDailyAuto & " AND BranchCode=" & lgBranchId
             blnTrans = ExecuteQuery(strsql, True, 180) <> 0
 
             strsql = " UPDATE accountmaster SET BCIssueCharges =" & (pApprAmt + pRiskAmt) & " WHERE Acno= " & pAcno
