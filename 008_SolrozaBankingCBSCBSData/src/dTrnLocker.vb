@@ -53,6 +53,7 @@ Public Class dTrnLocker
                    & " Order By TrnDate desc,Auto Desc"
             End If
             ds = OpenDataTable(strSql, "", True)
+            ReverseLockerDetails = ds
             If ds IsNot Nothing Then
                 ' When the locker has no rent transaction, neither table is changed.
                 If ds.Rows.Count = 1 Then
