@@ -35,6 +35,7 @@ Public Class dTrnMobileCharge
                                         Replace(Me.CustomerName, "'", "''") & "')"
 
             ExecuteQuery(strSQL, pConnObj, pTransObj)
+            Return True
         Catch ex As Exception
             LANVOVEXError(ex, "InsertUpdate", "dtransaction.vbdTrnTicketBook", True)
         End Try
