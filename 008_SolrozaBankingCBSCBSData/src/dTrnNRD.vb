@@ -55,7 +55,7 @@ Public Class dTrnNRD
         Try
 
             Dim strQuery As String = "select " & dbHelper.GetFieldNames(TableName)
-            strQuery = strQuery & " from TrnNRD order by code"
+            strQuery = strQuery & " from TrnNRD Where TrnDate between '" & GetDateStringForSQL(pFromTrnDate, False) & "' and '" & GetDateStringForSQL(pToTrnDate, False) & "' order by code"
             Return OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetList", gModuleName, True)
@@ -69,7 +69,7 @@ Public Class dTrnNRD
             Dim pRunningNo As String = varDate(0)
             Dim pYearPart As String = varDate(1)
             Dim pStDate As Date = DateSerial(pYear, CInt(pMonth), 1)
-            Dim pEndDate As Date = DateSerial(pYear, CInt(pMonth), 30)
+            Dim pEndDate As Date = DateSerial(pYear, CInt(pMonth) + 1, 0)
             Dim strMonth As String = pMonth.Replace("'", "''")
 
             Dim strQuery As String
@@ -110,7 +110,7 @@ Public Class dTrnNRD
                            " left(isnull(STR(t.Amount, 15),'') + space(15),15) + " & _
                            " Right('00' + rtrim(ltrim(convert(char(15),t.Acno))),15)  " & _
                            " from Bankparameters b, trnnrd t   where IsNull(t.Status,0) <> 9 and t.Authorised = 1  " & _
-                           " and trndate between  '" & strMonth & "/01/" & pYear & "'  and '" & strMonth & "/30/" & pYear & "' "
+                           " and trndate between  '" & strMonth & "/01/" & pYear & "'  and '" & strMonth & "/" & pEndDate.Day & "/" & pYear & "' "
             End If
             Return OpenDataTable(strQuery, TableName, True)
         Catch ex As Exception
