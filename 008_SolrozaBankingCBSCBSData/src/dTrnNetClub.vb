@@ -55,7 +55,7 @@ Partial Public Class dTrnNetClub
             sbSQL.Append(",")
             sbSQL.Append(Me.ScrollId.ToString)
             sbSQL.Append(",")
-            sbSQL.Append(Me.Amount.ToString)
+            sbSQL.Append(Me.Amount.ToString(System.Globalization.CultureInfo.InvariantCulture))
             sbSQL.Append(",'")
             ' Each single quote is doubled so the text stays inside its literal, for example
             ' Bank's becomes Bank''s.
@@ -100,6 +100,7 @@ Partial Public Class dTrnNetClub
             ' This runs on the caller's connection and transaction, so the row commits or rolls
             ' back with the caller's work.
             ExecuteQuery(lSQL, pConnObj, pTransObj)
+            Return True
         Catch ex As Exception
             basGen.LANVOVEXError(ex, "InsertUpdate", "dtransaction.dTrnNetClub", True)
         Finally
@@ -126,7 +127,7 @@ Partial Public Class dTrnNetClub
             sbSQL.Append(",")
             sbSQL.Append(Me.ScrollId.ToString)
             sbSQL.Append(",")
-            sbSQL.Append(Me.Amount.ToString)
+            sbSQL.Append(Me.Amount.ToString(System.Globalization.CultureInfo.InvariantCulture))
             sbSQL.Append(",'")
             sbSQL.Append(Replace(Me.Particulars.ToString, "'", "''"))
             sbSQL.Append("',")
@@ -377,6 +378,7 @@ Partial Public Class dTrnNetClub
     ''' TrnDate and EntryTime default to today rather than to an empty date.
     ''' </summary>
     Private Sub InitializeValues()
+        Auto = 0
         TrnDate = Date.Today
         UniqueNumber = 0
         TDBatchNumber = 0
@@ -385,18 +387,19 @@ Partial Public Class dTrnNetClub
         Particulars = ""
         OrgCRDR = 0
         OrgBankID = 0
-        OrgBankName = 0
+        OrgBankName = ""
         OrgBranchID = 0
-        OrgBranchName = 0
+        OrgBranchName = ""
         RespBankID = 0
-        RespBankName = 0
+        RespBankName = ""
         RespBranchID = 0
-        RespBranchName = 0
+        RespBranchName = ""
         OrgUser = 0
         Status = 0
         EntryTime = Date.Today
         ReversalNumber = 0
         ReversalAuto = 0
+        ReversalTime = Nothing
         LockForReversal = 0
     End Sub
 End Class
