@@ -37,9 +37,10 @@ Public Class dTrnNormalAscii
     Public Function InsertUpdateRecord(ByRef rs As DataTable) As Boolean
         Try
             Dim dRow As DataRow
+            Dim dictNextSrNo As New System.Collections.Generic.Dictionary(Of String, Integer)
             For Each dRow In rs.Rows
                 If dRow.RowState = DataRowState.Added Then
-                    dRow("BatchSrNo") = GetNextBatchSrNo(dRow("BranchCode"), dRow("BatchID"), dRow("PrimaryAcNo"))
+                    dRow("BatchSrNo") = NextNumberInSave(dictNextSrNo, dRow("BranchCode") & "|" & dRow("BatchID") & "|" & dRow("PrimaryAcNo"), Function() GetNextBatchSrNo(dRow("BranchCode"), dRow("BatchID"), dRow("PrimaryAcNo")))
                 End If
             Next
             InsertUpdateRecord = UpdateDataTable(rs, True)
