@@ -140,7 +140,7 @@ Public Class dTrnPointDetails
                 sQuery = " select t.BranchCode ,a.acno ,a.Name ,d.DepositNumber,sum(NoofUnits) as NoofUnits " & _
                          " from TrnPointDetails t,Accounts a,DepositMaster d " & _
                          " where t.acno = a.acno and t.BranchCOde = a.BranchCode and t.actype = " & _
-                         pAcType & "  and a.acno = d.acno and d.acno = t.acno and t.DepositNumber = d.DepositNumber  and t.BranchCOde between " & _
+                         pAcType & "  and a.acno = d.acno and d.acno = t.acno and t.DepositNumber = d.DepositNumber and d.BranchCode = t.BranchCode  and t.BranchCOde between " & _
                          pFBrCode & " and " & pTBrCode & "   and t.acno between " & _
                          pFAcno & " and " & pTAcno & "   and t.CalcDate between '" & _
                          GetDateStringForSQL(pFDate, False) & "' and '" & _
