@@ -246,7 +246,7 @@ Public Class dTrnRemitDetails
                     sSql = sSql & " And T.RemBranchCode=" & lngRemBranchCode
                 End If
             ElseIf BankSelection = BankSelectionEnum.OtherBank Then
-                sSql = sSql & " And (T.RemConstituentBankCode Is Not Null Or T.RemConstituentBankCode>0)"
+                sSql = sSql & " And (T.RemConstituentBankCode Is Not Null And T.RemConstituentBankCode>0)"
                 If lngRemBranchCode > 0 Then
                     sSql = sSql & " And T.RemConstituentBankCode=" & lngRemBranchCode
                 End If
@@ -326,7 +326,7 @@ Public Class dTrnRemitDetails
             If Not IsDBNull(pPayingBr) Then
                 If Not IsNothing(pPayingBr) Then
                     If pPayingBr <> 0 Then
-                        strSql = strSql & " and f.branchcode = " & pPayingBr
+                        strSql = strSql & " and f.rembranchcode = " & pPayingBr
                     End If
                 End If
             End If
@@ -381,7 +381,7 @@ Public Class dTrnRemitDetails
             If Not IsDBNull(pPayingBr) Then
                 If Not IsNothing(pPayingBr) Then
                     If pPayingBr <> 0 Then
-                        strSql1 = strSql1 & " and f.branchcode = " & pPayingBr
+                        strSql1 = strSql1 & " and f.rembranchcode = " & pPayingBr
                     End If
                 End If
             End If
@@ -461,14 +461,16 @@ Public Class dTrnRemitDetails
 
             If stBranchId > 0 Then
                 sSql = sSql & " and t.RemBranchCode >= " & stBranchId
-            ElseIf EndBranchId > 0 Then
+            End If
+            If EndBranchId > 0 Then
                 sSql = sSql & " and t.RemBranchCode <= " & EndBranchId
             End If
 
 
             If StDDAmt > 0 Then
                 sSql = sSql & " and d.Amount >= " & StDDAmt
-            ElseIf EndDDAmt > 0 Then
+            End If
+            If EndDDAmt > 0 Then
                 sSql = sSql & " and d.Amount <= " & EndDDAmt
             End If
 
@@ -495,10 +497,10 @@ Public Class dTrnRemitDetails
             sSql = ""
             ' Issue register: entries of account dblDDAcNo from DailyTransactions (Authorised 0)
             ' and monthlyTransactions, with UNION removing repeats. They are joined to remit rows
-            ' on Auto only. The drawee name comes from BranchMaster through RemBranchCode, so rows
+            ' on Auto and TrnDate. The drawee name comes from BranchMaster through RemBranchCode, so rows
             ' without a matching RemBranchCode drop out.
             If mFormtype = GenerateAsciiFile.DDISSUEASCII Then
-                sSql = "select t.trndate ,t.InstrumentNumber,b.Amount , t.Favouring, d.name as BrName from TrnRemitDetails t , branchmaster d , (select auto, trndate , Amount  From DailyTransactions  Where BranchCode = " & iBranchId & " and Authorised=0  and AcNo=" & dblDDAcNo & " Union  select auto, trndate , Amount  From monthlyTransactions  Where BranchCode = " & iBranchId & " and AcNo=" & dblDDAcNo & " ) b  where UPPER(t.Subtrcode)='" & SUBTRCODE.ToUpper().Replace("'", "''") & "' and t.Auto =b.Auto and t.rembranchCode=d.Code"
+                sSql = "select t.trndate ,t.InstrumentNumber,b.Amount , t.Favouring, d.name as BrName from TrnRemitDetails t , branchmaster d , (select auto, trndate , Amount  From DailyTransactions  Where BranchCode = " & iBranchId & " and Authorised=0  and AcNo=" & dblDDAcNo & " Union  select auto, trndate , Amount  From monthlyTransactions  Where BranchCode = " & iBranchId & " and AcNo=" & dblDDAcNo & " ) b  where UPPER(t.Subtrcode)='" & SUBTRCODE.ToUpper().Replace("'", "''") & "' and t.Auto =b.Auto and t.trndate =b.trndate and t.rembranchCode=d.Code"
 
                 If AdviceType = EnumClass.BCPOStatusEnum.Pending Then
                     sSql = sSql & " and (t.InstrumentStatus= " & AdviceType & " or t.InstrumentStatus is Null)"
@@ -539,7 +541,7 @@ Public Class dTrnRemitDetails
                     sSql = sSql & " t.RemConstituentBranchCode"
                 End If
                 sSql = sSql & "," & GetIsNullForSQL() & "(t.InstrumentStatus,0),t.SubTrCode, t.InstrumentNumber,b.Amount , b.Operator,b.Supervisor,t.BCRemarks" & _
-                " from TrnRemitDetails t , branchmaster d , (select auto, trndate , Amount ,CrDr,Operator,Supervisor From DailyTransactions  Where BranchCode = " & iBranchId & " and Authorised=0  Union  select auto, trndate , Amount ,CrDr,Operator,Supervisor From monthlyTransactions  Where BranchCode = " & iBranchId & " ) b  where UPPER(t.Subtrcode)='" & SUBTRCODE.ToUpper().Replace("'", "''") & "' and t.Auto =b.Auto and t.rembranchCode=d.Code"
+                " from TrnRemitDetails t , branchmaster d , (select auto, trndate , Amount ,CrDr,Operator,Supervisor From DailyTransactions  Where BranchCode = " & iBranchId & " and Authorised=0  Union  select auto, trndate , Amount ,CrDr,Operator,Supervisor From monthlyTransactions  Where BranchCode = " & iBranchId & " ) b  where UPPER(t.Subtrcode)='" & SUBTRCODE.ToUpper().Replace("'", "''") & "' and t.Auto =b.Auto and t.trndate =b.trndate and t.rembranchCode=d.Code"
 
                 If AdviceType = EnumClass.BCPOStatusEnum.Pending Then
                     sSql = sSql & " and (t.InstrumentStatus= " & AdviceType & " or t.InstrumentStatus is Null)"
@@ -547,10 +549,10 @@ Public Class dTrnRemitDetails
                     sSql = sSql & " and t.InstrumentStatus= " & AdviceType
                 End If
 
-                If Not (Trim(vStartDate) = "" Or IsDBNull(vStartDate)) Then
+                If Not (IsDBNull(vStartDate) OrElse Trim(vStartDate) = "") Then
                     sSql = sSql & " and t.trnDate >='" & GetDateStringForSQL(vStartDate, False) & "'"
                 End If
-                If Not (Trim(vEndDate) = "" Or IsDBNull(vEndDate)) Then
+                If Not (IsDBNull(vEndDate) OrElse Trim(vEndDate) = "") Then
                     sSql = sSql & " and  t.trnDate <='" & GetDateStringForSQL(vEndDate, False) & "'"
                 End If
                 If BankSelection = BankSelectionEnum.OwnBranch Then
@@ -811,7 +813,7 @@ Public Class dTrnRemitDetails
             If BankSelection = BankSelectionEnum.OwnBranch Then
                 sSql = sSql & " And (T.RemConstituentBankCode Is Null Or T.RemConstituentBankCode=0)"
             ElseIf BankSelection = BankSelectionEnum.OtherBank Then
-                sSql = sSql & " And (T.RemConstituentBankCode Is Not Null Or T.RemConstituentBankCode>0)"
+                sSql = sSql & " And (T.RemConstituentBankCode Is Not Null And T.RemConstituentBankCode>0)"
             End If
             sSql = sSql & " And (T.PrintStatus=0 OR T.PrintStatus is null)"
 
@@ -1205,7 +1207,7 @@ Public Class dTrnRemitDetails
         Try
             With strBuild
                 .Append("select " & GetFieldNames("trnremitdetails", "t") & " from trnremitdetails t " & _
-                    " where isnull(t.IsForConstituentBank,0)=1 and t.trndate between '" & GetDateStringForSQL(pWorkingDate.AddMonths(-6), False) & _
+                    " where " & GetIsNullForSQL() & "(t.IsForConstituentBank,0)=1 and t.trndate between '" & GetDateStringForSQL(pWorkingDate.AddMonths(-6), False) & _
                     "' and '" & GetDateStringForSQL(pWorkingDate, False) & _
               "'  and t.SubTrCode='DD' and (t.rembranchcode=" & pBranchId & " OR t.rembranchcode IN(SELECT Code FROM BranchMaster " & _
               "WHERE ParentBranch=" & pBranchId & "))  and t.instrumentnumber=" & pInstrNo)
