@@ -401,18 +401,18 @@ Public Class dTrnSpl
                 ExecuteQuery("create index index01 on TmpTop (TrnDate,TDBatchNumber)", False, 180)
                 ' These updates must run in this order. The name and currency lookups join on
                 ' TrfAcNo and TrfBranchCode, which this first update sets.
-                mSqlQuery = "Update TmpTop Set (TrfAcNo,TrfBranchCode ) = " & _
-                 "(SELECT ab.AcNo, ab.branchcode From TmpTop a, " & _
+                mSqlQuery = "Update TmpTop a Set (TrfAcNo,TrfBranchCode ) = " & _
+                 "(SELECT ab.AcNo, ab.branchcode From " & _
                   mTrnTableName & " ab WHERE " & _
                   IIf(pPeriodInd = 3, " ab.TrnDate BETWEEN '" & _
                                         GetDateStringForSQL(pFromTrnDate, False) & "' AND '" & GetDateStringForSQL(pToTrnDate, False) & "' and ", "") & _
-                  " a.TrnDate = ab.TrnDate AND a.TDBatchNumber = ab.TDBatchNumber and ab.status=0 and ab.CrDr IN (3,6) and ab.Authorised = 1 and NVL(ab.SystemGenerated,0)=0 and a.CrDr <> ab.CrDr AND a.AcNo <> ab.AcNo) "
+                  " a.TrnDate = ab.TrnDate AND a.TDBatchNumber = ab.TDBatchNumber and ab.status=0 and ab.CrDr IN (3,6) and ab.Authorised = 1 and NVL(ab.SystemGenerated,0)=0 and a.CrDr <> ab.CrDr AND a.AcNo <> ab.AcNo and rownum < 2) "
                 ExecuteQuery(mSqlQuery, False, 180)
-                mSqlQuery = "Update TmpTop Set (TrfAcName,TrfCurrencyCode ) = " & _
-                 "(SELECT ac.name, ac.CurrencyCode From TmpTop a, Accounts ac WHERE a.TrfAcNo = ac.AcNo)"
+                mSqlQuery = "Update TmpTop a Set (TrfAcName,TrfCurrencyCode ) = " & _
+                 "(SELECT ac.name, ac.CurrencyCode From Accounts ac WHERE a.TrfAcNo = ac.AcNo and rownum < 2)"
                 ExecuteQuery(mSqlQuery, False, 180)
-                mSqlQuery = "Update TmpTop Set TrfBranchName= " & _
-                "(sELECT b.name From TmpTop a, BranchMaster b WHERE a.TrfBranchCode=b.code )"
+                mSqlQuery = "Update TmpTop a Set TrfBranchName= " & _
+                "(sELECT b.name From BranchMaster b WHERE a.TrfBranchCode=b.code and rownum < 2)"
                 ExecuteQuery(mSqlQuery, False, 180)
                 mSqlQuery = "Select * from TmpTop "
 
@@ -507,6 +507,7 @@ Public Class dTrnSpl
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 DropTableExist("TmpTop", True)
                 If mTmpTable <> "" Then DropTableExist(mTmpTable, True)
+                If mCrtTmpTable <> "" Then DropTableExist(mCrtTmpTable, True)
             End If
         End Try
 
