@@ -47,7 +47,7 @@ Public Class dTrnSuspiciousDetails
             ExecuteQuery(sSQL, True, 180)
             Return True
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "UpdateSuspiciousCode", gModuleName, True)
         End Try
 
     End Function
