@@ -33,8 +33,10 @@ Public Class dTrnTicketBook
                                         EntryTime.ToString(SQLDATEFORMAT(False)) & "' )"
 
             ExecuteQuery(strSQL, pConnObj, pTransObj)
+            Return True
         Catch ex As Exception
             LANVOVEXError(ex, "InsertUpdate", "dtransaction.vbdTrnTicketBook", True)
+            Throw
         End Try
 
     End Function
@@ -51,6 +53,7 @@ Public Class dTrnTicketBook
             End If
         Catch ex As Exception
             LANVOVEXError(ex, "IsTicketAlreadyIssue", "dtransaction.vbdTrnTicketBook", True)
+            Throw
         End Try
 
     End Function
