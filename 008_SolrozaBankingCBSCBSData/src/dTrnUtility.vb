@@ -108,8 +108,9 @@ Public Class dTrnUtility
                 mSQL.Append(" and ( t.crdr=1 or (t.crdr=3 and t.tdbatchnumber in (select t1.TDBatchNumber from " & mTempViewName & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr = 1 ))) ")
                 mSQL.Append(" and t.type<26 ")
                 mSQL.Append(" and t.Trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "' ")
+                mSQL.Append(" and t.Trndate < '" & GetDateStringForSQL(pWorkingDate) & "' ")
                 mSQL.Append(" and t.AcNo not in (select tellerglacno from CashierAccounts where tellerglacno  is not null) ")
-                mSQL.Append(" and t.Amount >= 100000")
+                mSQL.Append(" and t.Amount >= " & iAmount)
 
             End If
 
@@ -212,6 +213,7 @@ Public Class dTrnUtility
                 mSQL.Append(" and ( t.crdr=1 or (t.crdr=3 and t.tdbatchnumber in (select t1.TDBatchNumber from " & mTempViewName & " t1 where t.TDBatchNumber=t1.TDBatchNumber and t.trndate=t1.trndate and t1.CrDr = 1 ))) ")
                 mSQL.Append(" and t.type<26 ")
                 mSQL.Append(" and t.Trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "' ")
+                mSQL.Append(" and t.Trndate < '" & GetDateStringForSQL(pWorkingDate) & "' ")
                 mSQL.Append(" and t.AcNo not in (select tellerglacno from CashierAccounts where tellerglacno  is not null) ")
                 mSQL.Append(" and a.basetype <> 1 and a.basetype <> 6")
 
@@ -261,6 +263,7 @@ Public Class dTrnUtility
 
             End If
 
+            mSQL.Remove(0, mSQL.Length)
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 mFinalTable = "tmpCIBFinal" & Now.ToString("ddMMyyHHmmssff")
                 mSQL.Append(" Create Table " & mFinalTable & " as ")
@@ -269,7 +272,6 @@ Public Class dTrnUtility
 
             End If
 
-            mSQL.Remove(0, mSQL.Length)
             mSQL.Append("select t.acno,t.auto,t.amount,t.trndate,case a.basetype when 2 then 'Saving' when 3 then 'Current' when 4 then 'Advance' when 5 then 'Loan' when 11 then 'Locker' when 12 then 'BankGuarantee' end as AcNature, ")
             mSQL.Append(" a.openingdate,(select count(*) from Jointnames j where j.Acno=a.Acno and j.Status<>9) as NoOfJointNames,")
             mSQL.Append(" a.name,case c.BaseType when 1 then 'Individual' when 2 then 'NRI' when 3 then 'Corporate' when 4 then 'Trust' when 5 then 'High Net Worth' when 6 then 'Society' end as CustNature,")
@@ -437,6 +439,7 @@ Public Class dTrnUtility
                 mSQL.Append(" and t.crdr < 4")
                 mSQL.Append(" and t.type<26 ")
                 mSQL.Append(" and t.Trndate between '" & GetDateStringForSQL(pFromDate) & "' and '" & GetDateStringForSQL(pToDate) & "' ")
+                mSQL.Append(" and t.Trndate < '" & GetDateStringForSQL(pWorkingDate) & "' ")
                 mSQL.Append(" and t.AcNo not in (select tellerglacno from CashierAccounts where tellerglacno  is not null) ")
                 mSQL.Append(" and a.basetype=6")
 
@@ -505,6 +508,8 @@ Public Class dTrnUtility
             mSQL.Append(" and t1.Acno=a.Acno and a.CustomerNumber=c.code and a.acno=d.acno ")
             If Not iAccountType = "" Then
                 mSQL.Append(" And A.AcType In (" & GetSafeAcTypeList(iAccountType) & ")")
+            ElseIf (pFromAcno <> 0 And pToAcNo <> 0) Then
+                mSQL.Append(" And A.Acno between " & pFromAcno & " and " & pToAcNo)
             End If
             ' With pIndividualDep = 1, each deposit row must reach iAmount by itself.
             ' Otherwise a row is kept when its account-day total does. Example with iAmount
