@@ -245,10 +245,11 @@ Mlabel: Return dt
         Dim strQuery As String
         Dim dVal As Object
         Try
-            ' Status is not checked, so a row marked 9 by MarkWrittenOffRejected still counts
-            ' while its Authorised stays 0.
+            ' Only rows with status 0 count, so a row marked 9 by MarkWrittenOffRejected does not,
+            ' even while its Authorised stays 0.
             strQuery = "Select Count(AcNo) From TrnWrittenoff " &
-                        "Where AcNo=" & pAcNo & " and " & GetIsNullForSQL() & "(Authorised,0)=0 "
+                        "Where AcNo=" & pAcNo & " and " & GetIsNullForSQL() & "(Authorised,0)=0 " &
+                        "and " & GetIsNullForSQL() & "(status,0)=0 "
             dVal = ExecuteScalar(strQuery)
             If IsDBNull(dVal) OrElse dVal = 0 Then
                 Return False
