@@ -140,9 +140,9 @@ Public Class dUsers
                 If rs.Rows(i).RowState = DataRowState.Added Then
                     lResult = rnd.NextNumber(RunningNumbersEnum.UserCode)
                     rs.Rows(i).Item("Code") = lResult
-                    rnd = Nothing
                 End If
             Next
+            rnd = Nothing
 
             InsertUpdateRecord = UpdateDataTable(rs)
 
@@ -491,7 +491,7 @@ Public Class dUsers
 
         Try
 
-            Dim lclChangeDate As String = CDate(pChangeDate).ToString("dd-MMM-yyyy", New CultureInfo("en-US")) & " " & TimeOfDay.ToString("HH:mm:ss")
+            Dim lclChangeDate As String = CDate(pChangeDate).ToString("dd-MMM-yyyy", New CultureInfo("en-US")) & " " & TimeOfDay.ToString("HH:mm:ss", New CultureInfo("en-US"))
 
             Dim mChangeDate As DateTime
             DateTime.TryParseExact(lclChangeDate, "dd-MMM-yyyy HH:mm:ss", New CultureInfo("en-US"), DateTimeStyles.None, mChangeDate)
@@ -504,7 +504,7 @@ Public Class dUsers
             dr("userid") = pUserAlpha
             dr("oldpassword") = pOldPassWord
             dr("newpassword") = pNewPassword
-            dr.Item("changedate") = pChangeDate
+            dr.Item("changedate") = mChangeDate
 
             If DBType = DataBaseTypeEnum.Oracle Then
                 dr.Item("Auto") = GetNextSequenceValue("SEQ_PasswordHistory")
@@ -602,7 +602,7 @@ Public Class dUsers
                    "and u.branchcode=b.code" & sBr
 
 
-            sSQL = sSQL & "and UPPER(u.AlphaCode) <> '" & SqlText(Users.ToUpper) & "' " & _
+            sSQL = sSQL & " and UPPER(u.AlphaCode) <> '" & SqlText(Users.ToUpper) & "' " & _
                           "and UPPER(a.currencycode)='" & SqlText(pCurrencyCode.ToUpper) & "' " & _
                           "and u.indicator<>9  and " & GetIsNullForSQL() & "(u.disabled,0)=0 "
 
@@ -867,7 +867,7 @@ Public Class dUsers
                 rsHistory.Rows.Add(dr)
                 AutoNo = AutoNo + 1
             Next
-            UpdateDataTable(rsHistory)
+            DisableInActiveUsers = UpdateDataTable(rsHistory)
 
             Exit Function
 
@@ -944,9 +944,11 @@ Public Class dUsers
 
             Try
                 strTempDate = "select " & GetIsNullForSQL() & "(UserDisabPeriod,0) From Bankparameters "
-                AllowedInActivePeriod = ExecuteScalar(strTempDate)
+                Dim objPeriod As Object = ExecuteScalar(strTempDate)
+                If IsNothing(objPeriod) OrElse IsDBNull(objPeriod) Then Throw New Exception("No UserDisabPeriod in BankParameters")
+                AllowedInActivePeriod = objPeriod
             Catch ex As Exception
-
+                Throw
             End Try
             Do
                 dtTempDate = DateAdd(DateInterval.Day, -(i + 1), pFromDate)
@@ -1009,8 +1011,10 @@ Public Class dUsers
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "GetTellerGlBalance", gModuleName)
         Finally
-            rsTemp.Clear()
-            rsTemp.Dispose()
+            If rsTemp IsNot Nothing Then
+                rsTemp.Clear()
+                rsTemp.Dispose()
+            End If
             rsTemp = Nothing
         End Try
     End Function
@@ -1339,11 +1343,12 @@ Public Class dUsers
                                 "Corrdate, Operator, Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                 "Select " & intLogInBranchcode & " , " & lngBatchId & ", 521 , 0 , " & _
                                 "'Stop', 'Old Value : Stop', 'Allow' , 'New Value : Allow' , AcNo, 0," & _
-                                GetDateStringForSQL(dtWorkingDate, False) & " , " & pOprId & " as Operator, " & pOprId & " as Supervisor, " & _
+                                "'" & GetDateStringForSQL(dtWorkingDate, False) & "' , " & pOprId & " as Operator, " & pOprId & " as Supervisor, " & _
                                 "1 as Authorised, " & _
                                 "a.acno as FirstCode, userid as SecondCode, " & _
                                 pNodeId & " from " & strTempTable & " a,users b where b.Code=a.userid " & _
                                  " and a.acno not in (select b.acno from AccountAccessForUsers b where b.userid=a.userid)")
+            ExecuteQuery(strSql0.ToString, False)
 
             strSql0.Length = 0
             strSql0.Append("insert into ChangeHistory " & _
@@ -1352,10 +1357,11 @@ Public Class dUsers
                                 "Corrdate, Operator, Supervisor, Authorised, FirstCode, SecondCode, Node) " & _
                                 "Select " & intLogInBranchcode & " , " & lngBatchId & ", 521 , 0 , " & _
                                 "'Allow', 'Old Value : Allow', 'Stop' , 'New Value : Stop' , AcNo, 0, " & _
-                                GetDateStringForSQL(dtWorkingDate, False) & ", " & pOprId & " as Operator, " & pOprId & " as Supervisor, " & _
+                                "'" & GetDateStringForSQL(dtWorkingDate, False) & "', " & pOprId & " as Operator, " & pOprId & " as Supervisor, " & _
                                 "1 as Authorised, " & _
                                 " a.acno as FirstCode, userid as SecondCode, " & _
-                                pNodeId & " from AccountAccessForUsers a,users b where b.Code=a.userid and a.acno not in (select b.acno from " & strTempTable & " b where b.uesrid=a.userid) ")
+                                pNodeId & " from AccountAccessForUsers a,users b where b.Code=a.userid and a.acno not in (select b.acno from " & strTempTable & " b where b.userid=a.userid) ")
+            ExecuteQuery(strSql0.ToString, False)
 
             Return True
         Catch ex As Exception
@@ -1430,7 +1436,7 @@ Public Class dUsers
 
             Return OpenDataTable(sql.ToString)
         Catch ex As Exception
-
+            Throw basGen.LANVOVEXError(ex, "GetListAllowedUser", gModuleName)
         End Try
 
 
@@ -1454,7 +1460,7 @@ Public Class dUsers
 
             Return OpenDataTable(sql.ToString)
         Catch ex As Exception
-
+            Throw basGen.LANVOVEXError(ex, "GetListBlockedUser", gModuleName)
         End Try
 
 
@@ -1497,7 +1503,8 @@ Public Class dUsers
 
         Try
             sql = "delete from AccountAccessNotAllowed where acno = " & dblAcno
-            ExecuteQuery(sql)
+            mRes = ExecuteQuery(sql)
+            Return CInt(mRes) <> 0
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "UnMarkAccessAllowAcno", gModuleName)
         Finally
@@ -1518,7 +1525,7 @@ Public Class dUsers
             End If
 
             mRes = ExecuteQuery(sql)
-
+            Return CInt(mRes) <> 0
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "UnMarkAccessAllowUser", gModuleName)
         Finally
@@ -1570,7 +1577,7 @@ Public Class dUsers
                 " from users U " & _
                 " left outer join Passinglevel_Net Pl on U.Passinglevel = PL.Code " & _
                 " left outer join (SELECT a.Code," + GetIsNullForSQL() + "(b.Descr,a.Descr) AS Descr  " & _
-                " FROM LevelDesc a LEFT OUTER JOIN LevelDesc b ON a.Code=b.Code AND UPPER(b.LangID)='" & lclCI.TextInfo.CultureName & "' " & _
+                " FROM LevelDesc a LEFT OUTER JOIN LevelDesc b ON a.Code=b.Code AND UPPER(b.LangID)='" & lclCI.TextInfo.CultureName.ToUpperInvariant() & "' " & _
                 " WHERE UPPER(a.LangID)='EN-US') LD on Pl.Code = LD.Code " & _
                 " left outer join Users UC on U.createdby = UC.Code " & _
                 " left outer join Users UA on U.authorisedby = UA.Code " & _
