@@ -91,8 +91,8 @@ Public Class dUtilityMaster
             ' LangId condition, so each language row of a service type produces its own result
             ' row.
             sQuery = sQuery & " Where A.acno = UM.acno And GL.acno = A.acno And GL.AccountNature = " & 10 & " and actp.code =a.actype and actp.currencycode =a.currencycode And " & GetIsNullForSQL() & "(A.Status,0)<>9 And A.Authorised=0 And UM.ServiceType=ST.Code"
-            sQuery = sQuery & " Order By A.Acno "
-            GetListForTrn = OpenDataTable(sQuery, TableName, True)
+            sQuery = sQuery & " And a.CurrencyCode=@p0 Order By A.Acno "
+            GetListForTrn = OpenParamTable(TableName, sQuery, strCurrencyCode & "")
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "GetListForTrn", gModuleName, True)
         End Try
