@@ -122,7 +122,7 @@ Public Class dVaultMaster : Inherits DataCommon
             " when v.VaultBaseType =6 then 'MixedNotes' end as vBaseType " & _
             " FROM VaultMaster v ,(SELECT a.vaulttype as vaulttype," & GetIsNullForSQL() & "(b.Description,a.Description) AS Description,a.langid" & _
             " FROM VaultType a LEFT OUTER JOIN VaultType b ON a.vaulttype=b.vaulttype " & _
-            " AND UPPER(b.LangID)='en-GB' WHERE UPPER(a.LangID)='EN-US') t,BranchMaster b " & _
+            " AND UPPER(b.LangID)='EN-GB' WHERE UPPER(a.LangID)='EN-US') t,BranchMaster b " & _
             " where v.VaultType = t.VaultType  and v.BranchCOde = b.code and " & GetIsNullForSQL() & "(v.Status,0) <> 9 and UPPER(v.CurrencyCode) = '" & pCurr.ToUpper.Replace("'", "''") & "' and v.VaultType = " & VaultType & _
             "   and v.VaultBaseType = " & VaultBaseType & " and v.BranchCode = " & BranchCode & "  "
             vTable = OpenDataTable(vSQL, TableName)
@@ -352,6 +352,7 @@ Public Class dVaultMaster : Inherits DataCommon
                     Code & "," & BranchCode & "," & Operationmode & ",'" & _
                     GetDateStringForSQL(OperationEntryDate) & "'," & EntryOpr & "," & iSpr & ")")
             End If
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertIntoVaultOperation", gModuleName)
         End Try
