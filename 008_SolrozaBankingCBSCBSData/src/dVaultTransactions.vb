@@ -33,12 +33,15 @@ Public Class dVaultTransactions
 
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
         Dim bResult As Boolean
+        Dim dicNextAuto As New System.Collections.Generic.Dictionary(Of String, Integer)
         Try
             For Each dr As DataRow In dt.Rows
                 If dr.RowState = DataRowState.Added Then
-                    ' Auto is looked up per row from the saved rows of that row's branch and date,
+                    ' Auto is looked up from the saved rows of that row's branch and date for the first
+                    ' new row of each branch and day, and counted on for further new rows of that pair,
                     ' so numbering starts again for each branch and day.
-                    dr("Auto") = GetNextVaultTrnAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate")))
+                    Dim sKey As String = CInt(dr("BranchCode")) & "|" & GetDateStringForSQL(CDate(dr("TrnDate")))
+                    dr("Auto") = NextNumberInSave(dicNextAuto, sKey, Function() GetNextVaultTrnAuto(CInt(dr("BranchCode")), CDate(dr("TrnDate"))))
                 End If
             Next
             bResult = UpdateDataTable(dt)
