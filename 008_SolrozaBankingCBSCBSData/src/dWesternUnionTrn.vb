@@ -71,9 +71,9 @@ Public Class dWesternUnionTrn
         Try
             dt = New DataTable
             pSql = "SELECT Auto FROM  WesternUnionTrn WHERE  RefDailyAuto = " & DailyAutoNo
-            ' IsNothing on a Date value is False, so the date and branch filter depends only on
-            ' pBranchcode being nonzero.
-            If Not IsNothing(pTrndate) And pBranchcode <> 0 Then
+            ' The date and branch filter applies only when a date is given and
+            ' pBranchcode is nonzero.
+            If pTrndate <> Nothing And pBranchcode <> 0 Then
                 pSql = pSql & " and TrnDate = '" & GetDateStringForSQL(pTrndate, False) & "'  and BranchCode = " & pBranchcode
             End If
             dt = OpenDataTable(pSql, TableName, True)
@@ -100,7 +100,7 @@ Public Class dWesternUnionTrn
         Dim pSQL As String
         Try
             ' The match ignores case, and quotes are doubled so the MCTN can contain apostrophes.
-            pSQL = "select " + dbHelper.GetFieldNames(TableName) + " * from WesternUnionTrn  where UPPER(MCTNNo) = '" & pMCTN.ToUpper.Replace("'", "''") & "'"
+            pSQL = "select " + dbHelper.GetFieldNames(TableName) + " from WesternUnionTrn  where UPPER(MCTNNo) = '" & pMCTN.ToUpper.Replace("'", "''") & "'"
             Return OpenDataTable(pSQL, "dWesternUnionTrn", True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDayEndListForCancelSQUAREOFF", gModuleName, True)
