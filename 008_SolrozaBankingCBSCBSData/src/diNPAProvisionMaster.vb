@@ -81,9 +81,12 @@ Public Class diNPAProvisionMaster
 
             tdTempNPA = OpenDataTable(mHOTransQuery, "TempNPA", True)
 
-            ' Only the first returned row is read.
+            ' Every returned row is added into the total.
             If tdTempNPA.Rows.Count > 0 Then
-                crOutTotIntProvAmt = tdTempNPA.Rows(0).Item(0)
+                crOutTotIntProvAmt = 0
+                For Each drNPA As DataRow In tdTempNPA.Rows
+                    crOutTotIntProvAmt += CDec(drNPA.Item(0))
+                Next
             End If
 
 
@@ -105,7 +108,10 @@ Public Class diNPAProvisionMaster
 
             ' With no matching row, both the out amount and decBaseAmt keep their incoming values.
             If tdTempNPA.Rows.Count > 0 Then
-                crOutTotPrinProvAmt = tdTempNPA.Rows(0).Item(0)
+                crOutTotPrinProvAmt = 0
+                For Each drNPA As DataRow In tdTempNPA.Rows
+                    crOutTotPrinProvAmt += CDec(drNPA.Item(0))
+                Next
                 decBaseAmt = tdTempNPA.Rows(0).Item(1)
 
             End If
