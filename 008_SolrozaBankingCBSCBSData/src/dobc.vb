@@ -86,10 +86,11 @@ Public Class dobc
         Try
 
             sSelQuery = " Select ObcNo,year from OBC "
+            sSelQuery = sSelQuery & " where BranchCode = " & pBranchCode
             'conditions are written in this way to incorporate for all else no check req
             If IsNothing(pYear) Or pYear = 0 Then
             Else
-                sSelQuery = sSelQuery & " where Year = " & pYear
+                sSelQuery = sSelQuery & " and Year = " & pYear
             End If
 
             If IsNothing(pBillType) Or pBillType = 0 Then
@@ -98,8 +99,8 @@ Public Class dobc
             End If
             sSelQuery = sSelQuery & " and "
 
-            ' Any operation not listed, including AllList, appends nothing after the trailing "
-            ' and ".
+            ' Any operation not listed, including AllList, adds no further filter after the
+            ' trailing " and ".
             Select Case pForOperation
                 Case EnOBCOperationType.AuthorisePurchase, EnOBCOperationType.AuthoriseDiscounting, EnOBCOperationType.AuthorisedReceive
                     sSelQuery = sSelQuery & " entryauthorised <> " & vcYesFlag & " and status <> " & vcStatusCancel & " and status <> " & vcSTATUSREJECT
@@ -126,6 +127,8 @@ Public Class dobc
                     sSelQuery = sSelQuery & " isrealised <> " & vcYesFlag & " and status = " & vcSTATUSRECEIVEAUTHORISE & " and status <> " & vcStatusCancel & " and status <> " & vcSTATUSREJECT
                 Case EnOBCOperationType.AuthoriseSettlementList
                     sSelQuery = sSelQuery & " isrealised = " & vcYesFlag & " and status = " & vcSTATUSRECIEVED & " and status <> " & vcStatusCancel & " and status <> " & vcSTATUSREJECT & " and realiseauthorised <> " & vcYesFlag
+                Case Else
+                    sSelQuery = sSelQuery & " 1 = 1 "
             End Select
 
             rstRecSet = OpenDataTable(sSelQuery, TableName, True)
@@ -246,7 +249,11 @@ Public Class dobc
             If pOwnBr = 1 Then
                 sCriteria = sCriteria & " and SendBranchCode between " & pFromSendBranch & " and " & pToSendBranch & " and sendtoselfbranch = 1 "
             ElseIf pOwnBr = 2 Then
-                sCriteria = sCriteria & " and SendBankName = '" & Replace(pFromOtherBankName, "'", "''") & "'  and (sendtoselfbranch is null or  sendtoselfbranch <> 1) "
+                If pToOtherBankName = "" Then
+                    sCriteria = sCriteria & " and SendBankName = '" & Replace(pFromOtherBankName, "'", "''") & "'  and (sendtoselfbranch is null or  sendtoselfbranch <> 1) "
+                Else
+                    sCriteria = sCriteria & " and SendBankName between '" & Replace(pFromOtherBankName, "'", "''") & "' and '" & Replace(pToOtherBankName, "'", "''") & "'  and (sendtoselfbranch is null or  sendtoselfbranch <> 1) "
+                End If
             ElseIf pOwnBr = 3 Then
                 sCriteria = sCriteria & " and SendBankCode = 999999 "
             End If
@@ -276,6 +283,9 @@ Public Class dobc
                 sSelQuery = sSelQuery & sCriteria
                 RecsAffected = ExecuteQuery(sSelQuery, True, 180)
                 pRecCnt = RecsAffected
+                If Not pReDespatch Then
+                    sCriteria = Replace(sCriteria, " and isdespatched <> 1 ", " and isdespatched = 1 and DespatchDate = '" & GetDateStringForSQL(pDespatchSchDate, False) & "' ")
+                End If
             Else
                 ' Sort order is chosen only for a preview. After an update sSortOrder stays unset,
                 ' concatenates as an empty string, and the reread is unordered.
