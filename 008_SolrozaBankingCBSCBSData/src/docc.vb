@@ -74,10 +74,10 @@ Public Class docc
 
             Dim sSqlStr As String
             ' Every later clause begins with "and", so each one attaches to the where clause
-            ' opened by the year filter.
-            sSqlStr = " Select OccNo,year from OCC "
+            ' opened in the base statement.
+            sSqlStr = " Select OccNo,year from OCC where 1 = 1 "
             If pYear > 0 Then
-                sSqlStr = sSqlStr & " where Year = " & pYear
+                sSqlStr = sSqlStr & " and Year = " & pYear
             End If
 
             If pBillType > 0 Then
@@ -264,7 +264,7 @@ Public Class docc
             If pOwnBr = BillKind.OwnBranch Then
                 sWhereStr &= " and SendBranchCode between " & pFromSendBranch & " and " & pToSendBranch & " and sendtoselfbranch = 1 and SendBankCode=999998 "
             ElseIf pOwnBr = BillKind.OtherBranch Then
-                sWhereStr &= " and (SendBankCode <> 999998 or SendBankcode is Null) and SendBankCode <> 999999 and (sendtoselfbranch is null or  sendtoselfbranch <> 1) "
+                sWhereStr &= " and (SendBankcode is Null or (SendBankCode <> 999998 and SendBankCode <> 999999)) and (sendtoselfbranch is null or  sendtoselfbranch <> 1) "
             ElseIf pOwnBr = BillKind.OtherInstitute Then
                 sWhereStr &= " and SendBankCode = 999999 "
             ElseIf pOwnBr = BillKind.AgentBranch Then
@@ -472,7 +472,7 @@ Public Class docc
             Dim sSqlStr As String
             sSqlStr = " Select max(Auto) from DueDateHistory where type = " & pBillsType & " And HistoryNo = " & OCCNumber & " And Year = " & pYear & " And BranchCode = " & pBranchCode
             dt = OpenDataTable(sSqlStr, TableName, True)
-            If dt.Rows.Count > 0 Then
+            If dt.Rows.Count > 0 AndAlso Not IsDBNull(dt.Rows(0).Item(0)) Then
                 Return True
             Else
                 Return False
@@ -579,7 +579,7 @@ Public Class docc
                 sSqlStr = " select max(Convert(int,isnull(schedulenumber,0))) as AutoNo from occ where year = " & Year
             End If
             Dt = OpenDataTable(sSqlStr, "", True)
-            Return CInt(Dt.Rows(0).Item("AutoNo")) + 1
+            Return CInt(IIf(IsDBNull(Dt.Rows(0).Item("AutoNo")), 0, Dt.Rows(0).Item("AutoNo"))) + 1
         Catch ex As Exception
 
             Throw LANVOVEXError(ex, "GetNewScheduleNo", gModuleName, True)
