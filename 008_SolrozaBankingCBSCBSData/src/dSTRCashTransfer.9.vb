@@ -93,6 +93,7 @@ Partial Public Class dSTRCashTransfer
                                   "and a.acno between " & pFAcno & " and " & pTAcno & " " & _
                                   "and c.Code = a.CustomerNumber "
             Else
+                If pEndDate Is Nothing Then pEndDate = pDate
                 'Added Datetime filter of Freeaz Date between and Account Open Date
                 'Freez date
                 Q = "select Distinct IDENTITY(int, 1,1) AS Auto, " &
@@ -172,7 +173,7 @@ Partial Public Class dSTRCashTransfer
                         "subStr(col1,154,20) as csvDrTurnOver," & _
                         "subStr(col1,174,20) as csvCrCashTurnOver," & _
                         "subStr(col1,194,20) as csvDrCashTurnOver" & _
-                        " from ARFACC", "", True)
+                        " from " & TempTable, "", True)
             ElseIf (ConfigurationManager.AppSettings("CTRCSVTYPE") & "").ToUpper() = "2" Then
                 ' Used when the CTRCSVTYPE setting is "2". A missing setting becomes an empty
                 ' string and falls to the branch below.
