@@ -96,6 +96,7 @@ Partial Public Class dSTRCashTransfer
                       "   and a.acno between " & pFAcno & " and " & pTAcno & "  " & _
                       " and  c.Country =co.code(+) and c.Occupation =o.code(+)   and UPPER(o.langid) = 'EN-US' and UPPER(co.LangId) = 'EN-US' and NVL(a.Status,0) <> 9  and NVL(a.Authorised,0)  = 0  "
             Else
+                If pEndDate Is Nothing Then pEndDate = pDate
                 Str = "  select  Distinct IDENTITY(int, 1,1) AS Auto, z.* into  " & TempTable & " from ( " & _
                   "  select left(isnull('INP','') + space(3),3) +" & _
                    "     Right('00' + rtrim(ltrim(convert(char(2),'" & tMonth & "'))),2) +" & _
