@@ -100,6 +100,7 @@ Partial Public Class dSTRCashTransfer
                         & " and a.branchcode = b.code ) "
 
             Else
+                If pEndDate Is Nothing Then pEndDate = pDate
                 mStrSql = "select distinct IDENTITY(int, 1,1) AS Auto, " _
                         & "left(isnull('LPE','') + space(3),3) " _
                         & "   +  Right('00' + rtrim(ltrim(convert(char(2),'" & mStrmm & "'))),2) " _
