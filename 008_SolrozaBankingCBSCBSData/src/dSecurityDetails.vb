@@ -117,6 +117,7 @@ Public Class dSecurityDetails
         Dim rw As DataRow
         Dim dAcno_CustNoBefore As Double
         Dim iLmtNo_SecId As Short
+        Dim nextNos As New System.Collections.Generic.Dictionary(Of String, Integer)
         Try
             For Each rw In rs.Rows
                 If rw.RowState = DataRowState.Added Then
@@ -129,9 +130,9 @@ Public Class dSecurityDetails
 
                     If IsDummy = False Then
                         If IsNothing(blnCstSecurityLine) = True Then
-                            rw("SerialNo") = GetNextSrNo(dAcno_CustNoBefore, iLmtNo_SecId, False)
+                            rw("SerialNo") = NextNumberInSave(nextNos, dAcno_CustNoBefore & "|" & iLmtNo_SecId, Function() GetNextSrNo(dAcno_CustNoBefore, iLmtNo_SecId, False))
                         Else
-                            rw("SerialNo") = GetNextSrNo(rw("CustNo"), rw("Code"), True)
+                            rw("SerialNo") = NextNumberInSave(nextNos, rw("CustNo") & "|" & rw("Code"), Function() GetNextSrNo(rw("CustNo"), rw("Code"), True))
                         End If
                     End If
                 End If
@@ -192,6 +193,9 @@ Public Class dSecurityDetails
                     sSql = sSql & sWhere & " and authorised=1"
                 Case EnumClass.AuthoIDEnum.ModifyAcCustomer, EnumClass.AuthoIDEnum.ModifyAccount
                     sSql = sSql & sWhere & " and authorised=2"
+                Case Else
+                    ' Other AuthoIds (limit and customer security line passes) pass this key's rows only.
+                    sSql = sSql & sWhere
             End Select
 
             l = ExecuteQuery(sSql, True, 180)
@@ -214,7 +218,7 @@ Public Class dSecurityDetails
             sSql = ""
             If AuthoId = EnumClass.AuthoIDEnum.NewAccount Or AuthoId = EnumClass.AuthoIDEnum.NewAcCustomer Then
                 sSql = "update securitydetails set authorised=0,supervisor=" & iSpr & ",status=9 where authorised=1"
-            ElseIf AuthoId = EnumClass.AuthoIDEnum.ModifyAccount Or AuthoId = EnumClass.AuthoIDEnum.ModifyCustomer Or AuthoId = EnumClass.AuthoIDEnum.Modification Then
+            ElseIf AuthoId = EnumClass.AuthoIDEnum.ModifyAccount Or AuthoId = EnumClass.AuthoIDEnum.ModifyCustomer Or AuthoId = EnumClass.AuthoIDEnum.ModifyAcCustomer Or AuthoId = EnumClass.AuthoIDEnum.Modification Then
                 sSql = "update securitydetails set authorised=0,supervisor=" & iSpr & " where authorised=2"
             End If
             ' The branch and key conditions start with " and", so they depend on the WHERE clause
