@@ -179,6 +179,7 @@ Public Class dSecurityData
                 ExecuteQuery(sSQL)
 
             End If
+            UpdateSecurityValue = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName)
