@@ -177,6 +177,7 @@ Public Class dSecurityMastDetHistory : Inherits DataCommon
             ExecuteQuery(Sql, True, 180)
             Sql = "update securitydetails set stockvalue = " & mNewval & " where acno = " & mAcno & " and limitno = " & mLimitNo
             ExecuteQuery(Sql, True, 180)
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSecurityDataList", gModuleName, True)
         End Try
