@@ -17,6 +17,27 @@ Public Class LimitJobTests
         Client.Run(AddressOf LimitScenario)
     End Sub
 
+    ' A limit against its own securities passes them with the limit's AuthoId (bLimit.Pass sends
+    ' LimitAuthorisation on to dSecurityDetails.Pass): that limit's pending security is passed, another
+    ' limit's pending security stays pending.
+    <Fact>
+    Public Sub PassingALimitsSecuritiesLeavesAnotherLimitsPendingSecurityAlone()
+        Client.Run(AddressOf SecurityPassScenario)
+    End Sub
+
+    Private Shared Sub SecurityPassScenario()
+        Dim acs() As Double = {1019040900001, 1019040900002}
+        For Each ac As Double In acs
+            Assert.True(New bSecurityDetails With {.BranchCode = LoanJobTests.Br, .Acno = ac, .LimitNo = 1, .Code = 1, .StockValue = 50000D,
+                .TotalValue = 50000D, .Status = 1, .Authorised = 1, .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False))
+        Next
+        Assert.True(New bSecurityDetails().Pass(EnumClass.AuthoIDEnum.LimitAuthorisation, LoanJobTests.Br, acs(0), 1, 0, 2))
+        Dim passed As New bSecurityDetails, other As New bSecurityDetails
+        Assert.True(passed.GetRecord(acs(0), 1, 1, False))
+        Assert.True(other.GetRecord(acs(1), 1, 1, False))
+        Assert.Equal({0S, 1S}, {passed.Authorised, other.Authorised})
+    End Sub
+
     Private Const CcType As Short = 40
 
     Private Shared Sub LimitScenario()
