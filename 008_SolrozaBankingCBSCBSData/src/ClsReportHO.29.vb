@@ -49,8 +49,8 @@ Partial Public Class ClsReportHO
                 ' UPPER. Keep the two in step when changing columns or filters.
                 If DBType = DataBaseTypeEnum.ORACLE Then
                     strsql = "select m.name,scrollid,mt.amount as cramt,mt.acno,mt.actype,mt.crdr, " & _
-                        " (select Sum(b.Amount) from " & MonthlyTrn & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and trndate='" & GetDateStringForSQL(mScrollDate, False) & "' and rownum < 2) as crdr3amt, " & _
-                         " (select Sum(b.Amount) from " & MonthlyTrn & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised=1 and trndate='" & GetDateStringForSQL(mScrollDate, False) & "' and rownum < 2) as crdr6amt, " & _
+                        " (select Sum(b.Amount) from " & MonthlyTrn & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and trndate='" & GetDateStringForSQL(mScrollDate, False) & "') as crdr3amt, " & _
+                         " (select Sum(b.Amount) from " & MonthlyTrn & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised=1 and trndate='" & GetDateStringForSQL(mScrollDate, False) & "') as crdr6amt, " & _
                             " mt.acno as macno,a.alphacode as mactype,(select alphacode from users where code = mt.operator) as operator, (select alphacode from users where code = mt.supervisor) as supervisor, " & _
                             " mt.entrynode , mt.auto,mt.currencyCode,mt.Particulars " & _
                             " from " & MonthlyTrn & " mt, accounttype a, accounts m " & _
@@ -73,8 +73,8 @@ Partial Public Class ClsReportHO
             Else
                 If DBType = DataBaseTypeEnum.ORACLE Then
                     strsql = "select m.name,scrollid,mt.Amount as cramt,mt.acno,mt.actype,mt.crdr, " & _
-                        " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and rownum < 2) as crdr3amt, " & _
-                        " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and rownum < 2) as crdr6amt, " & _
+                        " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1) as crdr3amt, " & _
+                        " (select Sum(b.Amount) from dailytransactions b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=6 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1) as crdr6amt, " & _
                         " mt.acno as macno,a.alphacode as mactype, (select alphacode from users where code = mt.operator) as operator, (select alphacode from users where code = mt.supervisor) as supervisor, " & _
                         " mt.entrynode , mt.auto,mt.currencyCode,mt.Particulars " & _
                         " from dailytransactions mt, accounttype a, accounts m " & _
