@@ -51,9 +51,8 @@ Public Class dBillCollection : Inherits DataCommon
     Public Function CheckFileStatus(ByVal pFileName As String) As Boolean
         Dim rs As DataTable
         Try
-            ' Quotes are replaced by backticks rather than doubled. A stored name containing a
-            ' quote therefore matches only if it was stored with backticks.
-            pFileName = Replace(pFileName, "'", "`")
+            ' Quotes are doubled, so a stored name containing a quote matches as stored.
+            pFileName = Replace(pFileName, "'", "''")
             Dim sSQL As String = dbHelper.GetSelectQuery(TableName) & " where UPPER(FileName) = '" & pFileName.Trim.ToUpper & "' "
 
             rs = OpenDataTable(sSQL, TableName, True)
