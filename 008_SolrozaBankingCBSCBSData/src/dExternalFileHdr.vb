@@ -39,9 +39,8 @@ Public Class dExternalFileHdr
     Public Function CheckFileStatus(ByVal pFileName As String) As Boolean
         Dim dt As New DataTable
         Try
-            ' Single quotes become backticks rather than being doubled, so a name matches only
-            ' stored names that have backticks in those places.
-            pFileName = Replace(pFileName, "'", "`")
+            ' Single quotes are doubled, so a name with a quote matches the name as stored.
+            pFileName = Replace(pFileName, "'", "''")
             dt = OpenDataTable("Select FileName from ExternalFileHdr where UPPER(FileName) = '" & pFileName.Trim.ToUpper & "'", dt, "", True)
             If dt.Rows.Count <> 0 Then
                 Return True
