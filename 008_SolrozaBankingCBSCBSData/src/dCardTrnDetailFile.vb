@@ -100,9 +100,9 @@ Public Class dCardTrnDetailFile
 
         ' TO Check of file of the same name is already posted
         Try
-            ' Quotes become backticks before the compare. The compare is trimmed and upper-cased,
+            ' Quotes are doubled before the compare. The compare is trimmed and upper-cased,
             ' so names differing only in case or outer spaces count as already imported.
-            pFileName = Replace(pFileName, "'", "`", , , CompareMethod.Binary)
+            pFileName = Replace(pFileName, "'", "''", , , CompareMethod.Binary)
             dsql = "Select count(FileName) from CardTrnHeaderFile where UPPER(FileName) = '" & pFileName.Trim().ToUpper() & "'"
             ob = ExecuteScalar(dsql, True)
             ' A DBNull count is treated as no match and returns False.
