@@ -85,6 +85,27 @@ Public Class StandingInstructionJobTests
     End Sub
 
     <Fact>
+    Public Sub AnInstructionDueOnAMissedDayIsExecutedByItsCode()
+        Client.Run(AddressOf MissedDayScenario)
+    End Sub
+
+    ' An instruction due on the 12th, a day after the branch's last transaction date (the 11th) and past its
+    ' grace, executed on its own by its code on the 14th: the missed day's 100 is posted.
+    Private Shared Sub MissedDayScenario()
+        DailyDepositJobTests.OpenBranch()
+        OpenHead(DepositJobTests.FundsHead, "J16 FD FUNDS", Br)
+        Dim cust As Integer = NewCustomer(Br, "USHA RAO")
+        Dim sb As Double = OpenAccountAt(Br, "USHA RAO", 10, cust, Checker(), True)
+        GovernmentJobTests.Transfer(Br, DepositJobTests.FundsHead, sb, 1000D, "J15 FUNDS")
+        Dim si As SI = NewSI(sb, OpenRD(cust))
+        si.NextMaturityDate = WorkingDate.AddDays(-2)
+        Assert.True(si.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New SI With {.Code = si.Code, .Supervisor = Checker()}.Pass(Br, EnumClass.AuthoIDEnum.StandingInstructionAdd))
+        Assert.True(New SI().siExecute(Br, si.Code, 3, Checker()))
+        Assert.Equal(900D, Balance(sb))
+    End Sub
+
+    <Fact>
     Public Sub ASweepBetweenTwoAccountsIsEnteredAndPassed()
         Client.Run(AddressOf SweepScenario)
     End Sub
