@@ -93,7 +93,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
             ' block at 192 covers any other date, or an unknown working date, and reads the
             ' Balances history for that day. For a given call only one of the two creates
             ' strTableName.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = vNewTrialBalDate And Not IsDBNull(vNewTrialBalDate)) Then
+            If Not IsDate(pDate) OrElse (IsDate(pDate) AndAlso Not IsDBNull(vNewTrialBalDate) AndAlso pDate = vNewTrialBalDate) Then
                 If IsNothing(pBranchCode) And shBrColsolidated = 2 Then
                     If blnOnLineTB = True Then
                         strGLTableName = "VGLPL"
@@ -223,7 +223,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
             End If
             ' Historical date. Balances is inner-joined on trndate, so an account with no
             ' Balances row for pDate is left out of the report rather than shown as zero.
-            If IsDate(pDate) And (IsDBNull(vNewTrialBalDate) Or pDate <> vNewTrialBalDate) Then
+            If IsDate(pDate) AndAlso (IsDBNull(vNewTrialBalDate) OrElse pDate <> vNewTrialBalDate) Then
                 If IsNothing(pBranchCode) And shBrColsolidated = 2 Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                         strConSelectSql = "Create Table  " & strTableName & " AS Select a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " & _
@@ -433,7 +433,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                     strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
                     ' Off the working date, rates come from currencyhistory for pDate instead
                     ' of the current currency table.
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCurr = "currencyhistory"
                         strCondukr = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal  "
@@ -446,7 +446,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                              " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     Call ExecuteQuery(strConSelectSql, False, 180)
                     strCondukr = ""
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCondukr = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
                     strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4)"
@@ -456,7 +456,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                     Dim lngCcy As Long = 0
                     Dim strCurr As String = "currency"
                     strRbal = GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as rbal "
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         ' That day's historical rates are copied into #TCCY123. The copy is
                         ' used only when the call returns a positive count. Otherwise the
                         ' current currency rates remain in use.
@@ -484,7 +484,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                     Dim strCondukr As String = ""
                     Dim strCurr As String = "currency"
                     strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCurr = "currencyhistory"
                         strCondukr = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
@@ -494,7 +494,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                              " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     Call ExecuteQuery(strConSelectSql, False, 180)
                     strCondukr = ""
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCondukr = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
                     strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4)"
@@ -503,7 +503,7 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
                     Dim lngCcy As Long = 0
                     Dim strCurr As String = "currency"
                     strRbal = GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as rbal "
-                    If pDate <> CDate(vNewTrialBalDate) Then
+                    If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strConSelectSql = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngCcy = ExecuteQuery(strConSelectSql, False, 180)
                         If lngCcy > 0 Then
