@@ -151,6 +151,9 @@ Partial Public Class dBranchDayEnd
                 End With
 
 
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return clsReport.m_Report
