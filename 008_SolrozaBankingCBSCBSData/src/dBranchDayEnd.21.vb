@@ -164,6 +164,9 @@ Partial Public Class dBranchDayEnd
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & UserId & " / " & TerminalId
                 Catch ex As Exception
                 End Try
+            Else
+                blndata = False
+                Return Nothing
             End If
 
             blndata = True
@@ -278,6 +281,9 @@ Partial Public Class dBranchDayEnd
                     DirectCast(cls.m_Report.ReportDefinition.ReportObjects("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & UserId & " / " & TerminalId
                 Catch ex As Exception
                 End Try
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return cls.m_Report
