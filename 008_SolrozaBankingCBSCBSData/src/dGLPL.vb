@@ -543,6 +543,9 @@ EndSQL:
                     End If
 
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             RecPaymemtRep = rpt.m_Report
@@ -863,6 +866,9 @@ EndSQL:
                     .DataDefinition.FormulaFields.Item("WithTurnOver").Text = crt
 
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             RecPaymentBaseType = rpt.m_Report
@@ -1299,6 +1305,9 @@ EndSQL:
 
 
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             MonitoryGroupWiseReport = rpt.m_Report
