@@ -1845,6 +1845,9 @@ lblcontinue1:
                     CType(.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "GL PL Transaction Report from Date : " & pFromDate.ToString("dd/MM/yyyy") & " To " & pToDate.ToString("dd/MM/yyyy") & " For Branch " & pFromBr & " and " & pToBr & ", A/c No between " & pFromAc & " To " & pToAc
                     CType(.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & Date.Today.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             GetGLPLStatment = objRptDoc.m_Report
