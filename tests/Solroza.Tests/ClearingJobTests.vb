@@ -284,6 +284,27 @@ Public Class ClearingJobTests
         Assert.Equal(700101, back.ChqNo)
     End Sub
 
+    <Fact>
+    Public Sub AClearingFilesRowsSavedTogetherEachGetTheirOwnSerial()
+        Client.Run(AddressOf AsciiScenario)
+    End Sub
+
+    ' Two rows of an imported clearing file saved in one call (dTrnClearingAscii) are numbered 1 and 2
+    ' in their batch.
+    Private Shared Sub AsciiScenario()
+        Dim db As New Solroza.Banking.CBS.CBSData.dTrnClearingAscii
+        Dim batch As Integer = db.GetNextBatchId(1001)
+        Dim rs As DataTable = db.GetRecord(1001, batch, 0)
+        For Each amt As Decimal In {700D, 800D}
+            Dim r As DataRow = rs.NewRow
+            r("BranchCode") = 1001 : r("BatchID") = batch : r("BatchSrNo") = 0 : r("TrnDate") = WorkingDate : r("Amount") = amt
+            rs.Rows.Add(r)
+        Next
+        Assert.True(db.InsertUpdateRecord(rs))
+        Assert.Equal(700D, CDec(db.GetRecord(1001, batch, 1).Rows(0)("Amount")))
+        Assert.Equal(800D, CDec(db.GetRecord(1001, batch, 2).Rows(0)("Amount")))
+    End Sub
+
     ' An authorised customer with a passed SB account (type 10).
     Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
         Dim no As Integer = NewCustomer(1001, name)
