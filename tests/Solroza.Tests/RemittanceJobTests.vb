@@ -73,6 +73,8 @@ Public Class RemittanceJobTests
         Assert.True(issued.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first, WorkingDate, amount))
         Assert.Equal(5000D, amount)
         Assert.Equal("KIRAN TRADERS", issued.Favouring)
+        ' Asked for by the branch it is drawn on (the paying branch, 1001), the draft issued at Br is found.
+        Assert.Equal(1, New bTrnRemitDetails().GetDDQryDetails(first, Series, pPayingBr:=1001).Rows.Count)
 
         ' The first draft is paid at branch 1001, on which it is drawn.
         Dim paid As New bDDPaid With {.BranchCode = 1001, .Acno = DDHead, .AlphaCode = Series, .InstrumentNumber = first,
