@@ -38,6 +38,7 @@ Public Class dTrnMobileCharge
             Return True
         Catch ex As Exception
             LANVOVEXError(ex, "InsertUpdate", "dtransaction.vbdTrnTicketBook", True)
+            Throw
         End Try
 
     End Function
@@ -57,6 +58,7 @@ Public Class dTrnMobileCharge
             End If
         Catch ex As Exception
             LANVOVEXError(ex, "IsChargeWithThisID", "dtransaction.dTrnMobileCharge", True)
+            Throw
         End Try
 
     End Function
