@@ -43,6 +43,7 @@ Public Class dTrnDABSBillPayment
 			Return True
 		Catch ex As Exception
 			LANVOVEXError(ex, "InsertUpdate", "dtransaction.TrnDABSBillPayment")
+			Throw
 		End Try
 	End Function
 
