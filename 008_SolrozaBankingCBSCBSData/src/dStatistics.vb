@@ -1044,7 +1044,7 @@ savedata:
             Else
                 sQry = String.Format(" SELECT a.Code AS Code,ISNULL(b.Descr,a.Descr) AS Descr FROM SubSector a LEFT OUTER JOIN SubSector b ON a.Code=b.Code AND b.LangID='{0}' ", langid.ToUpper)
                 sQry = sQry & String.Format(" INNER JOIN Sector c ON c.Code={0} AND UPPER(c.LangID)='EN-US' AND a.Code >= ISNULL(c.StartCode,0) AND a.Code <= ISNULL(c.EndCode,0) ", SectorCode)
-                sQry = sQry & String.Format(" WHERE UPPER(a.LangID)='en-US' ORDER BY {0}", IIf(OrderBy = 0, "Code", "Descr"))
+                sQry = sQry & String.Format(" WHERE UPPER(a.LangID)='EN-US' ORDER BY {0}", IIf(OrderBy = 0, "Code", "Descr"))
             End If
             GetSubSectorList = OpenDataTable(sQry, "", True)
         Catch ex As Exception
