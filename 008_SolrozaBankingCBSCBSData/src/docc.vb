@@ -123,6 +123,8 @@ Public Class docc
                     ' already authorised for realisation.
                     sSqlStr = sSqlStr & " realised = " & vcYesFlag & " and status = " & vcSTATUSRECIEVED & " and status <> " & vcStatusCancel & " and status <> " & vcStatusCancel & " and realiseauthorise <> " & vcyesFlag
 
+                Case Else
+                    sSqlStr = sSqlStr & " 1 = 1 "
             End Select
             Return OpenDataTable(sSqlStr, TableName, True)
 
@@ -295,6 +297,9 @@ Public Class docc
                 sUpdateSqlStr = sUpdateSqlStr & sWhereStr
 
                 pRecCnt = ExecuteQuery(sUpdateSqlStr, True, 180)
+                If pReDespatch = False Then
+                    sWhereStr = Replace(sWhereStr, " and despatched <> " & vcyesFlag & " ", " and despatched = " & vcyesFlag & " and despatchdate = '" & GetDateStringForSQL(CDate(pDespatchSchDate), False) & "' ")
+                End If
 
             ElseIf pReDespatch = True Then
 
