@@ -354,9 +354,8 @@ Public Class dobc
             sSelQuery = " Select max(Auto) from DueDateHistory where type = " & pBillsType & " And HistoryNo = " & OBCNumber & " And Year = " & pYear & " And BranchCode = " & pBranchCode
             rstRecSet = OpenDataTable(sSelQuery, TableName, True)
 
-            ' An aggregate query always returns one row. So this test is about the query result,
-            ' not about whether history exists.
-            If rstRecSet.Rows.Count > 0 Then
+            ' An aggregate query always returns one row; a null max means no history exists.
+            If rstRecSet.Rows.Count > 0 AndAlso Not IsDBNull(rstRecSet.Rows(0).Item(0)) Then
                 RestoreFromHist = True
 
             Else
