@@ -1,5 +1,6 @@
 Imports System.Globalization
 Imports System.Threading
+Imports Solroza.Banking.CBS.CBSData
 Imports Solroza.Banking.CBS.CBSProc
 Imports Solroza.Banking.CBS.Enums
 
@@ -107,6 +108,24 @@ Public Class VaultJobTests
         End With
         Return t
     End Function
+
+    <Fact>
+    Public Sub TwoVaultEntriesOfADaySavedTogetherTakeTheirOwnNumbers()
+        Client.Run(AddressOf TwoEntriesScenario)
+    End Sub
+
+    ' Two new rows of one branch and day in one save: each takes its own Auto.
+    Private Shared Sub TwoEntriesScenario()
+        Dim data As New dVaultTransactions
+        Dim dt As DataTable = data.GetRecordByDailyAuto(-1, #12/14/2026#, 1098)
+        For i As Integer = 1 To 2
+            Dim r As DataRow = dt.NewRow
+            r("BranchCode") = 1098 : r("TrnDate") = #12/14/2026# : r("Amount") = 100D * i
+            dt.Rows.Add(r)
+        Next
+        Assert.True(data.InsertUpdateRecord(dt))
+        Assert.Equal(CInt(dt.Rows(0)("Auto")) + 1, CInt(dt.Rows(1)("Auto")))
+    End Sub
 
     Private Shared Sub SetTellerGLEntry(ByVal value As Short)
         Dim bank As New bBankParameters
