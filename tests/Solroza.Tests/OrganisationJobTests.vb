@@ -111,6 +111,15 @@ Public Class OrganisationJobTests
 
 
     <Fact>
+    Public Sub TheHeadCashierListOfAllBranchesLoads()
+        Client.Run(AddressOf HeadCashierListScenario)
+    End Sub
+
+    Private Shared Sub HeadCashierListScenario()
+        Assert.NotNull(New bUsers().GetTellerListForHeadCashier(0, "INR"))
+    End Sub
+
+    <Fact>
     Public Sub BankAndTheStartingBranchAreReadBack()
         Client.Run(AddressOf BankScenario)
     End Sub
