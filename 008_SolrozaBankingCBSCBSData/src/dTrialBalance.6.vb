@@ -404,7 +404,7 @@ Partial Public Class dTrialBalance
                                                                 ds("Srno") = lngSrNo
                                                                 ds("Flag") = "AAAA"
                                                                 ds(0) = strTempAcno
-                                                                ds(1) = Space(4) & Trim(.Rows(0)("Name") & "")
+                                                                ds(1) = Space(4) & Trim(ds2("Name") & "")
                                                                 rsBalSheet.Rows.Add(ds)
                                                             End If
                                                             blnAcExistsForBranches = True
