@@ -289,8 +289,6 @@ Public Class dSignatures
                 Return Nothing
             End If
 
-            ' The header fields are filled only when the report definition loads, but blndata
-            ' is set to True and m_Report is returned either way.
             If oRptData.GetReport(9009, RptFileTypeEnum.CrystalReport, True) Then
                 oRptData.m_Report.Database.Tables(0).SetDataSource(rs)
                 With oRptData.m_Report.ReportDefinition
@@ -301,6 +299,9 @@ Public Class dSignatures
                     CType(.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Signatures /PhotoGraph not Recevied As On  : " & workingdate
                     CType(.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), TextObject).Text = "System Date : " & Now.Date
                 End With
+            Else
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return oRptData.m_Report
