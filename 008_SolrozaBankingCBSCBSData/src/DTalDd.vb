@@ -608,10 +608,6 @@ Public Class dTppInsuranceTrn
         End Try
     End Function
 
-    ''' <summary>
-    ''' Any exception, including one from a caller-supplied query, returns Nothing rather than
-    ''' raising an error. Callers must test for Nothing.
-    ''' </summary>
     Public Function GetRecordByTPPAuto(ByVal pTPPAuto As Integer, ByVal pTrnDate As Object, Optional ByRef sQuery As Object = Nothing) As DataTable
         Dim rs As DataTable
         Dim strQuery As String
@@ -629,13 +625,13 @@ Public Class dTppInsuranceTrn
 
             Return rs
         Catch ex As Exception
-            Return Nothing
+            Throw LANVOVEXError(ex, "GetRecordByTPPAuto", gModuleName, True)
         End Try
 
     End Function
 
     ''' <summary>
-    ''' One number from GetNextAutoNo is written to Auto on rows in the Added state only.
+    ''' Rows in the Added state get numbers counting up from GetNextAutoNo.
     ''' Modified rows keep their key. Any exception returns False instead of being raised.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef dt As DataTable) As Boolean
@@ -643,7 +639,7 @@ Public Class dTppInsuranceTrn
             Dim Auto As Integer = GetNextAutoNo(TableName)
 
             For Each dr As DataRow In dt.Rows
-                If dr.RowState = DataRowState.Added Then dr("Auto") = Auto
+                If dr.RowState = DataRowState.Added Then dr("Auto") = Auto : Auto += 1
             Next
 
             Return UpdateDataTable(dt, True)
