@@ -93,12 +93,13 @@ Partial Public Class dTrialBalance
             lngSrNo = 0
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' On Oracle these are ordinary tables and must be dropped in Finally. On SQL
-                ' Server the # prefix makes them session temporary tables. The time suffix
-                ' separates runs in different seconds.
-                strMainTable = TableName & Now.ToString("ddMMyyhhmmss")
-                strTableName = "TrialBal" & Now.ToString("ddMMyyhhmmss")
-                strDumyTableName = "TrialBalAsset" & Now.ToString("ddMMyyhhmmss")
-                strDumyTableName1 = "TrialBalLiab" & Now.ToString("ddMMyyhhmmss")
+                ' Server the # prefix makes them session temporary tables. A random suffix
+                ' separates runs, also within the same second.
+                Dim strRunId As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+                strMainTable = TableName & strRunId
+                strTableName = "TrialBal" & strRunId
+                strDumyTableName = "TrialBalAsset" & strRunId
+                strDumyTableName1 = "TrialBalLiab" & strRunId
             Else
                 strMainTable = "#TrialBalance" & Now.ToString("ddMMyyhhmmss")
                 strTableName = "#TrialBal" & Now.ToString("ddMMyyhhmmss")
@@ -392,6 +393,7 @@ Partial Public Class dTrialBalance
                         ' Rates for a past date are copied into #TCCY123. The copy replaces the
                         ' current currency table only when it reports rows; otherwise today's
                         ' rates are used.
+                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
@@ -440,6 +442,7 @@ Partial Public Class dTrialBalance
                     intResult = 0
                     strAppcTable = "currency"
                     If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
+                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
