@@ -64,6 +64,8 @@ Public Class OrganisationJobTests
         term.USERCODE1 = login.code : term.Attached = 1 : term.AttachedBy = 1 : term.Level = 3
         Assert.True(term.IsValid(), term.ErrorStr)
         Assert.True(term.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        ' The count of terminals comes back from the CountTotalTerminals procedure.
+        Assert.Equal(CInt(Rows("select count(code) from terminals").Rows(0)(0)), CInt(term.TotalTermials))
 
         Dim teller As New bUsers With {.LogInBranch = 1001}
         Assert.True(teller.GetRecordbyAlphacode("teller" & no))
