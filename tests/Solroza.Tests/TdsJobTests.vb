@@ -51,6 +51,8 @@ Public Class TdsJobTests
         Assert.True(exempt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), exempt.ErrorStr)
         Assert.True(exempt.GetRecord(cust))
         Assert.True(New bTDSExemption().PassReject(2, exempt.Auto_Renamed, EnumClass.TransactionPassRejectEnum.Pass))
+        ' Passing saves the declaration under the number it was entered with.
+        Assert.True(New bTDSExemption().GetRecordByAuto(exempt.Auto_Renamed))
         Assert.False(interest.IsTDSApplicable(fd, 12000D, rate))
         Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
 
