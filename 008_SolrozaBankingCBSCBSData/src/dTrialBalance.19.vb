@@ -49,8 +49,8 @@ Partial Public Class dTrialBalance
             vBankNature = GetBankNature()
             lngSrNo = 0
             'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
-            'Append DateTime to Table name, so that Multiple Instances can be run
-            strTableName = TableName & Now.ToString("ddMMyyhhmmss")
+            'Append a random suffix to the Table name, so that Multiple Instances can be run
+            strTableName = TableName & Guid.NewGuid().ToString("N").Substring(0, 8)
             ' This defaults to the working date, but the table and rate choices below compare
             ' pDate itself with vrWorkingDate.
             vrTrialBalDate = vrWorkingDate
@@ -402,10 +402,9 @@ Partial Public Class dTrialBalance
             If GLPLOption = 4 Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ' On SQL Server the leading # makes this a session temporary table. The Oracle
-                    ' name is a real table that is dropped in Finally. The suffix is to the second
-                    ' on a 12-hour clock, so names differ only when run times differ at that
-                    ' resolution.
-                    strDumyTableName = "TrialBalCurr" & Now.ToString("ddMMyyhhmmss")
+                    ' name is a real table that is dropped in Finally. Its random suffix keeps
+                    ' separate runs apart.
+                    strDumyTableName = "TrialBalCurr" & Guid.NewGuid().ToString("N").Substring(0, 8)
                 Else
                     strDumyTableName = "#TrialBalCurr" & Now.ToString("ddMMyyhhmmss")
                 End If
@@ -497,6 +496,7 @@ Partial Public Class dTrialBalance
                     If pDate <> CDate(vrWorkingDate) Then
                         ' Copies that day's history rates into a session temporary table so the
                         ' joins below read one consistent set.
+                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
                         strSQL = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngTemp = ExecuteQuery(strSQL, False, 180)
                         ' When ExecuteQuery returns zero for the copy, the current rates in
