@@ -93,12 +93,13 @@ Partial Public Class dTrialBalance
             lngSrNo = 0
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 ' On Oracle these are ordinary tables and must be dropped in Finally. On SQL
-                ' Server the # prefix makes them session temporary tables. The time suffix
-                ' separates runs in different seconds.
-                strMainTable = TableName & Now.ToString("ddMMyyhhmmss")
-                strTableName = "TrialBal" & Now.ToString("ddMMyyhhmmss")
-                strDumyTableName = "TrialBalAsset" & Now.ToString("ddMMyyhhmmss")
-                strDumyTableName1 = "TrialBalLiab" & Now.ToString("ddMMyyhhmmss")
+                ' Server the # prefix makes them session temporary tables. A random suffix
+                ' separates runs, also within the same second.
+                Dim strRunId As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+                strMainTable = TableName & strRunId
+                strTableName = "TrialBal" & strRunId
+                strDumyTableName = "TrialBalAsset" & strRunId
+                strDumyTableName1 = "TrialBalLiab" & strRunId
             Else
                 strMainTable = "#TrialBalance" & Now.ToString("ddMMyyhhmmss")
                 strTableName = "#TrialBal" & Now.ToString("ddMMyyhhmmss")
@@ -116,7 +117,7 @@ Partial Public Class dTrialBalance
             ' reads current balances, including pending clearing on the whole-bank path. The next
             ' block handles any other date, or a missing working date, and reads the Balances
             ' snapshot for pDate.
-            If Not IsDate(pDate) Or (IsDate(pDate) And pDate = wrkdate And Not IsDBNull(wrkdate)) Then
+            If Not IsDate(pDate) OrElse (IsDate(pDate) AndAlso Not IsDBNull(wrkdate) AndAlso pDate = wrkdate) Then
                 If IsNothing(pBranchCode) Then
                     strTable = "GLPL"
                     ' When blnBalanceBeforePLInit is set, a table named GLPL followed by the
@@ -214,7 +215,7 @@ Partial Public Class dTrialBalance
 
             ' When wrkdate is DBNull this block always runs, because the first block needs a
             ' non-null working date.
-            If IsDate(pDate) And (IsDBNull(wrkdate) Or pDate <> wrkdate) Then
+            If IsDate(pDate) AndAlso (IsDBNull(wrkdate) OrElse pDate <> wrkdate) Then
 
                 If IsNothing(pBranchCode) Then
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -361,7 +362,7 @@ Partial Public Class dTrialBalance
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     Dim whcls As String = ""
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         strAppcTable = "currencyhistory"
                         whcls = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -375,7 +376,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery(strQuery, False, 180)
 
                     whcls = ""
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         whcls = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
 
@@ -388,10 +389,11 @@ Partial Public Class dTrialBalance
 
                     intResult = 0
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         ' Rates for a past date are copied into #TCCY123. The copy replaces the
                         ' current currency table only when it reports rows; otherwise today's
                         ' rates are used.
+                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
@@ -419,7 +421,7 @@ Partial Public Class dTrialBalance
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     Dim whcls As String = ""
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         strAppcTable = "currencyhistory"
                         whcls = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
@@ -429,7 +431,7 @@ Partial Public Class dTrialBalance
                          " accounts a, (select code,nvl(notrate,0) as notrate from " & strAppcTable & whcls & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     ExecuteQuery(strQuery, False, 180)
                     whcls = ""
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
                         whcls = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
                     strQuery = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strAppcTable & " where UPPER(code) = '" & pConsoleCurrency.ToUpper.Replace("'", "''") & "'" & whcls & "),4), " & _
@@ -439,7 +441,8 @@ Partial Public Class dTrialBalance
                 Else
                     intResult = 0
                     strAppcTable = "currency"
-                    If pDate <> CDate(wrkdate) Then
+                    If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
+                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
@@ -466,7 +469,7 @@ Partial Public Class dTrialBalance
                 'Our new addition of SrNo in search
 
                 ExecuteQuery(strQuery, False, 180)
-                strQuery = "Create Table " & strDumyTableName & " as Select Balancesheettype as btype, Sum(rbal) as subgrptotal, subgroup as Descr, subgroupauto as Code from " & strMainTable & " group by Balancesheettype,SubGroupAuto,subgroup"
+uptablOra:      strQuery = "Create Table " & strDumyTableName & " as Select Balancesheettype as btype, Sum(rbal) as subgrptotal, subgroup as Descr, subgroupauto as Code from " & strMainTable & " group by Balancesheettype,SubGroupAuto,subgroup"
                 ExecuteQuery(strQuery, False, 180)
                 strQuery = "Update " & strMainTable & " set Subgrouptotal = (select subgrptotal from " & strDumyTableName & " where Code = SubGroupAuto) where SubGroupAuto in (select Code from " & strDumyTableName & " where Code = SubGroupAuto)"
                 ExecuteQuery(strQuery, False, 180)
@@ -484,7 +487,7 @@ Partial Public Class dTrialBalance
                     ExecuteQuery("Drop table " & strDumyTableName, False, 180)
                     ExecuteQuery("Drop table " & strDumyTableName1, False, 180)
                     blnFlag = True
-                    GoTo uptabl
+                    GoTo uptablOra
                 End If
 
                 ExecuteQuery("Update " & strMainTable & " set subgrouptotal = 0, grouptotal = 0", False, 180)
@@ -522,7 +525,7 @@ Partial Public Class dTrialBalance
                         If ri("rbal") < 0 Then
                             dblAmount = ri("rbal") + ri("pclg")
                             If ri("ContraAcno") > 0 Then
-                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount & " where acno=" & ri("ContraAcno"), False, 180)
+                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & ri("ContraAcno"), False, 180)
                                 dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=0 where acno=" & ri("Acno"), False, 180)
                             End If
                         End If
@@ -531,7 +534,7 @@ Partial Public Class dTrialBalance
                         If ri("rbal") > 0 Then
                             dblAmount = ri("rbal") + ri("pclg")
                             If ri("ContraAcno") > 0 Then
-                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount & " where acno=" & ri("ContraAcno"), False, 180)
+                                dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=" & dblAmount.ToString(System.Globalization.CultureInfo.InvariantCulture) & " where acno=" & ri("ContraAcno"), False, 180)
                                 dbcrFlag = ExecuteQuery("update " & strTableName & " set rbal=0 where acno=" & ri("Acno"), False, 180)
                             End If
                         End If

@@ -35,8 +35,10 @@ Public Class dTrnMobileCharge
                                         Replace(Me.CustomerName, "'", "''") & "')"
 
             ExecuteQuery(strSQL, pConnObj, pTransObj)
+            Return True
         Catch ex As Exception
             LANVOVEXError(ex, "InsertUpdate", "dtransaction.vbdTrnTicketBook", True)
+            Throw
         End Try
 
     End Function
@@ -56,6 +58,7 @@ Public Class dTrnMobileCharge
             End If
         Catch ex As Exception
             LANVOVEXError(ex, "IsChargeWithThisID", "dtransaction.dTrnMobileCharge", True)
+            Throw
         End Try
 
     End Function
