@@ -72,9 +72,9 @@ Public Class bIWChqImage
         Try
 
             ' A null Auto or BranchCode becomes 0, and a null TrnDate stays DBNull.
-            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto").Value) = True, 0, rsMain.Rows(0).Item("Auto").Value)
-            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate").Value) = True, DBNull.Value, rsMain.Rows(0).Item("TrnDate").Value)
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode").Value) = True, 0, rsMain.Rows(0).Item("BranchCode").Value)
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto")) = True, 0, rsMain.Rows(0).Item("Auto"))
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate")) = True, DBNull.Value, rsMain.Rows(0).Item("TrnDate"))
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode")) = True, 0, rsMain.Rows(0).Item("BranchCode"))
             FillImageFromRS(mvarFrontSide, 1)
             FillImageFromRS(mvarBackSide, 2)
         Catch ex As Exception
@@ -88,9 +88,9 @@ Public Class bIWChqImage
             dr = rsMain.Rows(0)
             ' Zero is written back as DBNull, the reverse of FillProperties, so 0 and null count
             ' as the same value for Auto and BranchCode.
-            dr("Auto").Value = IIf(Auto_Renamed = 0, DBNull.Value, Auto_Renamed)
-            dr("TrnDate").Value = TrnDate
-            dr("BranchCode").Value = IIf(BranchCode = 0, DBNull.Value, BranchCode)
+            dr("Auto") = IIf(Auto_Renamed = 0, DBNull.Value, Auto_Renamed)
+            dr("TrnDate") = TrnDate
+            dr("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
             FillRsWithImages(mvarFrontSide, 1)
             FillRsWithImages(mvarBackSide, 2)
             Exit Sub
@@ -190,13 +190,13 @@ Public Class bIWChqImage
             ' Side 1 is FrontSide and side 2 is BackSide. Any other number leaves tmpSize at 0 and
             ' gives an empty string.
             If ImageType = 1 Then
-                If IsDBNull(rsMain.Rows(0).Item("FrontSide").Value) Then
+                If IsDBNull(rsMain.Rows(0).Item("FrontSide")) Then
                     myImage = DBNull.Value
                     Exit Sub
                 End If
                 tmpSize = rsMain.Rows(0).Item("FrontSide").ActualSize
             ElseIf ImageType = 2 Then
-                If IsDBNull(rsMain.Rows(0).Item("BackSide").Value) Then
+                If IsDBNull(rsMain.Rows(0).Item("BackSide")) Then
                     myImage = DBNull.Value
                     Exit Sub
                 End If

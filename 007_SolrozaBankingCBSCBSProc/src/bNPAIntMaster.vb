@@ -193,22 +193,22 @@ Public Class bNPAIntMaster
 	Private Sub FillProperties()
 		Try
 
-			Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto").Value), 0, rsMain.Rows(0)("Auto").Value)
-			Acno = IIf(IsDBNull(rsMain.Rows(0)("AcNo").Value), 0, rsMain.Rows(0)("AcNo").Value)
-			ApplyDate = IIf(IsDBNull(rsMain.Rows(0)("ApplyDate").Value), System.DBNull.Value, rsMain.Rows(0)("ApplyDate").Value)
-			IntNature = IIf(IsDBNull(rsMain.Rows(0)("IntNature").Value), 0, rsMain.Rows(0)("IntNature").Value)
-			Amount = IIf(IsDBNull(rsMain.Rows(0)("Amount").Value), 0, rsMain.Rows(0)("Amount").Value)
-			EffDate = IIf(IsDBNull(rsMain.Rows(0)("EffDate").Value), System.DBNull.Value, rsMain.Rows(0)("EffDate").Value)
-			AmountRec = IIf(IsDBNull(rsMain.Rows(0)("AmountRec").Value), 0, rsMain.Rows(0)("AmountRec").Value)
-			LastDtRec = IIf(IsDBNull(rsMain.Rows(0)("LastDtRec").Value), System.DBNull.Value, rsMain.Rows(0)("LastDtRec").Value)
-			ReverseAmount = IIf(IsDBNull(rsMain.Rows(0)("ReverseAmount").Value), 0, rsMain.Rows(0)("ReverseAmount").Value)
-			ReverseDate = IIf(IsDBNull(rsMain.Rows(0)("ReverseDate").Value), System.DBNull.Value, rsMain.Rows(0)("ReverseDate").Value)
-			WaiveAmount = IIf(IsDBNull(rsMain.Rows(0)("WaiveAmount").Value), 0, rsMain.Rows(0)("WaiveAmount").Value)
-			WaiveDate = IIf(IsDBNull(rsMain.Rows(0)("WaiveDate").Value), System.DBNull.Value, rsMain.Rows(0)("WaiveDate").Value)
-			NetAmount = IIf(IsDBNull(rsMain.Rows(0)("NetAmount").Value), 0, rsMain.Rows(0)("NetAmount").Value)
-            Particular = IIf(IsDBNull(rsMain.Rows(0)("Particular").Value), "", rsMain.Rows(0)("Particular").Value)
-			Status = IIf(IsDBNull(rsMain.Rows(0)("Status").Value), 0, rsMain.Rows(0)("Status").Value)
-			NormalDate = IIf(IsDBNull(rsMain.Rows(0)("NormalDate").Value), System.DBNull.Value, rsMain.Rows(0)("NormalDate").Value)
+			Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto")), 0, rsMain.Rows(0)("Auto"))
+			Acno = IIf(IsDBNull(rsMain.Rows(0)("AcNo")), 0, rsMain.Rows(0)("AcNo"))
+			ApplyDate = IIf(IsDBNull(rsMain.Rows(0)("ApplyDate")), System.DBNull.Value, rsMain.Rows(0)("ApplyDate"))
+			IntNature = IIf(IsDBNull(rsMain.Rows(0)("IntNature")), 0, rsMain.Rows(0)("IntNature"))
+			Amount = IIf(IsDBNull(rsMain.Rows(0)("Amount")), 0, rsMain.Rows(0)("Amount"))
+			EffDate = IIf(IsDBNull(rsMain.Rows(0)("EffDate")), System.DBNull.Value, rsMain.Rows(0)("EffDate"))
+			AmountRec = IIf(IsDBNull(rsMain.Rows(0)("AmountRec")), 0, rsMain.Rows(0)("AmountRec"))
+			LastDtRec = IIf(IsDBNull(rsMain.Rows(0)("LastDtRec")), System.DBNull.Value, rsMain.Rows(0)("LastDtRec"))
+			ReverseAmount = IIf(IsDBNull(rsMain.Rows(0)("ReverseAmount")), 0, rsMain.Rows(0)("ReverseAmount"))
+			ReverseDate = IIf(IsDBNull(rsMain.Rows(0)("ReverseDate")), System.DBNull.Value, rsMain.Rows(0)("ReverseDate"))
+			WaiveAmount = IIf(IsDBNull(rsMain.Rows(0)("WaiveAmount")), 0, rsMain.Rows(0)("WaiveAmount"))
+			WaiveDate = IIf(IsDBNull(rsMain.Rows(0)("WaiveDate")), System.DBNull.Value, rsMain.Rows(0)("WaiveDate"))
+			NetAmount = IIf(IsDBNull(rsMain.Rows(0)("NetAmount")), 0, rsMain.Rows(0)("NetAmount"))
+            Particular = IIf(IsDBNull(rsMain.Rows(0)("Particular")), "", rsMain.Rows(0)("Particular"))
+			Status = IIf(IsDBNull(rsMain.Rows(0)("Status")), 0, rsMain.Rows(0)("Status"))
+			NormalDate = IIf(IsDBNull(rsMain.Rows(0)("NormalDate")), System.DBNull.Value, rsMain.Rows(0)("NormalDate"))
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "FillProperties", g_modName)
 		End Try
@@ -221,22 +221,22 @@ Public Class bNPAIntMaster
 		Try
 			' Always writes row 0 of the loaded table, whatever row was added last.
 			dr = rsMain.Rows(0)
-			dr("Auto").Value = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
-			dr("AcNo").Value = IIf(Acno = 0, System.DBNull.Value, Acno)
-			dr("ApplyDate").Value = ApplyDate
-			dr("IntNature").Value = IIf(IntNature = 0, System.DBNull.Value, IntNature)
-			dr("Amount").Value = IIf(Amount = 0, System.DBNull.Value, Amount)
-			dr("EffDate").Value = EffDate
-			dr("AmountRec").Value = IIf(AmountRec = 0, System.DBNull.Value, AmountRec)
-			dr("LastDtRec").Value = LastDtRec
-			dr("ReverseAmount").Value = IIf(ReverseAmount = 0, System.DBNull.Value, ReverseAmount)
-			dr("ReverseDate").Value = ReverseDate
-			dr("WaiveAmount").Value = IIf(WaiveAmount = 0, System.DBNull.Value, WaiveAmount)
-			dr("WaiveDate").Value = WaiveDate
-			dr("NetAmount").Value = IIf(NetAmount = 0, System.DBNull.Value, NetAmount)
-            dr("Particular").Value = IIf(Particular = "", System.DBNull.Value, Particular)
-			dr("Status").Value = IIf(Status = 0, System.DBNull.Value, Status)
-			dr("NormalDate").Value = NormalDate
+			dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
+			dr("AcNo") = IIf(Acno = 0, System.DBNull.Value, Acno)
+			dr("ApplyDate") = ApplyDate
+			dr("IntNature") = IIf(IntNature = 0, System.DBNull.Value, IntNature)
+			dr("Amount") = IIf(Amount = 0, System.DBNull.Value, Amount)
+			dr("EffDate") = EffDate
+			dr("AmountRec") = IIf(AmountRec = 0, System.DBNull.Value, AmountRec)
+			dr("LastDtRec") = LastDtRec
+			dr("ReverseAmount") = IIf(ReverseAmount = 0, System.DBNull.Value, ReverseAmount)
+			dr("ReverseDate") = ReverseDate
+			dr("WaiveAmount") = IIf(WaiveAmount = 0, System.DBNull.Value, WaiveAmount)
+			dr("WaiveDate") = WaiveDate
+			dr("NetAmount") = IIf(NetAmount = 0, System.DBNull.Value, NetAmount)
+            dr("Particular") = IIf(Particular = "", System.DBNull.Value, Particular)
+			dr("Status") = IIf(Status = 0, System.DBNull.Value, Status)
+			dr("NormalDate") = NormalDate
 		Catch ex As Exception
 			Throw LANVOVEXError(ex, "FillRs", g_modName)
 		End Try
@@ -306,7 +306,7 @@ Public Class bNPAIntMaster
             g_dbu = New dNPAIntMaster
             rsTemp = g_dbu.GetRecord(1, l_sSql)
             If rsTemp.Rows.Count Then
-                getNextAuto = IIf(IsDBNull(rsTemp.Rows(0)("maxno").Value), 0, rsTemp.Rows(0)("maxno").Value) + 1
+                getNextAuto = IIf(IsDBNull(rsTemp.Rows(0)("maxno")), 0, rsTemp.Rows(0)("maxno")) + 1
                 Exit Function
             Else
                 getNextAuto = 0
@@ -334,7 +334,7 @@ Public Class bNPAIntMaster
             If rsTemp.Rows.Count Then
                 ' MIN always returns one row, so when nothing is unpaid this value is DBNull. The
                 ' Else branch gives the same result for an empty table.
-                getInterestPendingSince = rsTemp.Rows(0)("intunpaind").Value
+                getInterestPendingSince = rsTemp.Rows(0)("intunpaind")
                 Exit Function
             Else
                 getInterestPendingSince = System.DBNull.Value
@@ -359,7 +359,7 @@ Public Class bNPAIntMaster
             l_sSql = "select sum(netamount) as intunpaid from npaintmaster where status  =1 and acno =" & Acno
 			rsTemp = g_dbu.GetRecord(1, l_sSql)
 			If rsTemp.Rows.Count Then
-				getNpaIntPending = IIf(IsDBNull(rsTemp.Rows(0)("intunpaid").Value), 0, rsTemp.Rows(0)("intunpaid").Value)
+				getNpaIntPending = IIf(IsDBNull(rsTemp.Rows(0)("intunpaid")), 0, rsTemp.Rows(0)("intunpaid"))
 				Exit Function
 			Else
 				getNpaIntPending = 0

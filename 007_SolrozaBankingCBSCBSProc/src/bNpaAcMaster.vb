@@ -205,26 +205,26 @@ Public Class bNpaAcMaster
     ''' </summary>
     Private Sub FillProperties()
         Try
-            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto").Value), 0, rsMain.Rows(0).Item("Auto").Value)
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("Branchcode").Value), 0, rsMain.Rows(0).Item("Branchcode").Value)
-            Acno = IIf(IsDBNull(rsMain.Rows(0).Item("Acno").Value), 0, rsMain.Rows(0).Item("Acno").Value)
-            DateofCal = IIf(IsDBNull(rsMain.Rows(0).Item("DateofCal").Value), DBNull.Value, rsMain.Rows(0).Item("DateofCal").Value)
-            EffDate = IIf(IsDBNull(rsMain.Rows(0).Item("EffDate").Value), DBNull.Value, rsMain.Rows(0).Item("EffDate").Value)
-            NPACode = IIf(IsDBNull(rsMain.Rows(0).Item("NpaCode").Value), 0, rsMain.Rows(0).Item("NpaCode").Value)
-            NpaReasion1 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion1").Value), 0, rsMain.Rows(0).Item("NpaReasion1").Value)
-            NpaReasion2 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion2").Value), 0, rsMain.Rows(0).Item("NpaReasion2").Value)
-            NpaReasion3 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion3").Value), 0, rsMain.Rows(0).Item("NpaReasion3").Value)
-            NpaReasion4 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion4").Value), 0, rsMain.Rows(0).Item("NpaReasion4").Value)
-            NpaReasion5 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion5").Value), 0, rsMain.Rows(0).Item("NpaReasion5").Value)
-            NpaReasion6 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion6").Value), 0, rsMain.Rows(0).Item("NpaReasion6").Value)
-            NpaReasion7 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion7").Value), 0, rsMain.Rows(0).Item("NpaReasion7").Value)
-            NpaReasion8 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion8").Value), 0, rsMain.Rows(0).Item("NpaReasion8").Value)
-            NpaReasion9 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion9").Value), 0, rsMain.Rows(0).Item("NpaReasion9").Value)
-            NpaReasion10 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion10").Value), 0, rsMain.Rows(0).Item("NpaReasion10").Value)
-            NormalDate = IIf(IsDBNull(rsMain.Rows(0).Item("NormalDate").Value), DBNull.Value, rsMain.Rows(0).Item("NormalDate").Value)
-            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status").Value), 0, rsMain.Rows(0).Item("Status").Value)
-            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator").Value), 0, rsMain.Rows(0).Item("Operator").Value)
-            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor").Value), 0, rsMain.Rows(0).Item("Supervisor").Value)
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto")), 0, rsMain.Rows(0).Item("Auto"))
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("Branchcode")), 0, rsMain.Rows(0).Item("Branchcode"))
+            Acno = IIf(IsDBNull(rsMain.Rows(0).Item("Acno")), 0, rsMain.Rows(0).Item("Acno"))
+            DateofCal = IIf(IsDBNull(rsMain.Rows(0).Item("DateofCal")), DBNull.Value, rsMain.Rows(0).Item("DateofCal"))
+            EffDate = IIf(IsDBNull(rsMain.Rows(0).Item("EffDate")), DBNull.Value, rsMain.Rows(0).Item("EffDate"))
+            NPACode = IIf(IsDBNull(rsMain.Rows(0).Item("NpaCode")), 0, rsMain.Rows(0).Item("NpaCode"))
+            NpaReasion1 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion1")), 0, rsMain.Rows(0).Item("NpaReasion1"))
+            NpaReasion2 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion2")), 0, rsMain.Rows(0).Item("NpaReasion2"))
+            NpaReasion3 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion3")), 0, rsMain.Rows(0).Item("NpaReasion3"))
+            NpaReasion4 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion4")), 0, rsMain.Rows(0).Item("NpaReasion4"))
+            NpaReasion5 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion5")), 0, rsMain.Rows(0).Item("NpaReasion5"))
+            NpaReasion6 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion6")), 0, rsMain.Rows(0).Item("NpaReasion6"))
+            NpaReasion7 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion7")), 0, rsMain.Rows(0).Item("NpaReasion7"))
+            NpaReasion8 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion8")), 0, rsMain.Rows(0).Item("NpaReasion8"))
+            NpaReasion9 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion9")), 0, rsMain.Rows(0).Item("NpaReasion9"))
+            NpaReasion10 = IIf(IsDBNull(rsMain.Rows(0).Item("NpaReasion10")), 0, rsMain.Rows(0).Item("NpaReasion10"))
+            NormalDate = IIf(IsDBNull(rsMain.Rows(0).Item("NormalDate")), DBNull.Value, rsMain.Rows(0).Item("NormalDate"))
+            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
+            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator")), 0, rsMain.Rows(0).Item("Operator"))
+            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor")), 0, rsMain.Rows(0).Item("Supervisor"))
         Catch exc As Exception
             Throw LANVOVEXError(exc, "FillProperties", g_modName)
         End Try
@@ -235,36 +235,36 @@ Public Class bNpaAcMaster
     Private Sub FillRs()
         Try
             dr = rsMain.Rows(0)
-            dr("Auto").Value = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
-            dr("Branchcode").Value = IIf(BranchCode = 0, 0, BranchCode)
-            dr("Acno").Value = IIf(Acno = 0, 0, Acno)
+            dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
+            dr("Branchcode") = IIf(BranchCode = 0, 0, BranchCode)
+            dr("Acno") = IIf(Acno = 0, 0, Acno)
             ' Unlike NormalDate, DateofCal and EffDate are written as they are, with no mapping
             ' from Nothing to DBNull.
-            dr("DateofCal").Value = DateofCal
-            dr("EffDate").Value = EffDate
+            dr("DateofCal") = DateofCal
+            dr("EffDate") = EffDate
             ' A code of 0 is saved as 1. A record whose NpaCode is null or 0 loads as 0 and goes
             ' back as 1.
-            dr("NpaCode").Value = IIf(NPACode = 0, 1, NPACode)
-            dr("NpaReasion1").Value = IIf(NpaReasion1 = 0, 0, NpaReasion1)
-            dr("NpaReasion2").Value = IIf(NpaReasion2 = 0, 0, NpaReasion2)
-            dr("NpaReasion3").Value = IIf(NpaReasion3 = 0, 0, NpaReasion3)
-            dr("NpaReasion4").Value = IIf(NpaReasion4 = 0, 0, NpaReasion4)
-            dr("NpaReasion5").Value = IIf(NpaReasion5 = 0, 0, NpaReasion5)
-            dr("NpaReasion6").Value = IIf(NpaReasion6 = 0, 0, NpaReasion6)
-            dr("NpaReasion7").Value = IIf(NpaReasion7 = 0, 0, NpaReasion7)
-            dr("NpaReasion8").Value = IIf(NpaReasion8 = 0, 0, NpaReasion8)
-            dr("NpaReasion9").Value = IIf(NpaReasion9 = 0, 0, NpaReasion9)
-            dr("NpaReasion10").Value = IIf(NpaReasion10 = 0, 0, NpaReasion10)
+            dr("NpaCode") = IIf(NPACode = 0, 1, NPACode)
+            dr("NpaReasion1") = IIf(NpaReasion1 = 0, 0, NpaReasion1)
+            dr("NpaReasion2") = IIf(NpaReasion2 = 0, 0, NpaReasion2)
+            dr("NpaReasion3") = IIf(NpaReasion3 = 0, 0, NpaReasion3)
+            dr("NpaReasion4") = IIf(NpaReasion4 = 0, 0, NpaReasion4)
+            dr("NpaReasion5") = IIf(NpaReasion5 = 0, 0, NpaReasion5)
+            dr("NpaReasion6") = IIf(NpaReasion6 = 0, 0, NpaReasion6)
+            dr("NpaReasion7") = IIf(NpaReasion7 = 0, 0, NpaReasion7)
+            dr("NpaReasion8") = IIf(NpaReasion8 = 0, 0, NpaReasion8)
+            dr("NpaReasion9") = IIf(NpaReasion9 = 0, 0, NpaReasion9)
+            dr("NpaReasion10") = IIf(NpaReasion10 = 0, 0, NpaReasion10)
             ' Only Nothing becomes DBNull here. A loaded DBNull.Value is already null and passes
             ' through unchanged.
-            dr("NormalDate").Value = IIf(IsNothing(NormalDate), DBNull.Value, NormalDate)
+            dr("NormalDate") = IIf(IsNothing(NormalDate), DBNull.Value, NormalDate)
             ' Like NpaCode, a status of 0 is stored as 1, so 0 never reaches the column from this
             ' class.
-            dr("Status").Value = IIf(Status = 0, 1, Status)
+            dr("Status") = IIf(Status = 0, 1, Status)
             ' For Operator and Supervisor, 0 means no staff member and is saved as null. This
             ' matches FillProperties, which loads null as 0, so they survive a round trip.
-            dr("Operator").Value = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
-            dr("Supervisor").Value = IIf(Supervisor = 0, DBNull.Value, Supervisor)
+            dr("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
+            dr("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
         Catch exc As Exception
             Throw LANVOVEXError(exc, "FillRs", g_modName)
         End Try

@@ -209,21 +209,21 @@ Public Class bNpaProvisionMaster
 
             ' Reads only the first row. A null number becomes 0, and a null date stays DBNull
             ' rather than a default date.
-            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto").Value), 0, rsMain.Rows(0)("Auto").Value)
-            Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno").Value), 0, rsMain.Rows(0)("Acno").Value)
-            DateofCalculation = IIf(IsDBNull(rsMain.Rows(0)("DateofCalculation").Value), System.DBNull.Value, rsMain.Rows(0)("DateofCalculation").Value)
-            NPACode = IIf(IsDBNull(rsMain.Rows(0)("NpaCode").Value), 0, rsMain.Rows(0)("NpaCode").Value)
-            NpaNature = IIf(IsDBNull(rsMain.Rows(0)("NpaNature").Value), 0, rsMain.Rows(0)("NpaNature").Value)
-            BaseAmount = IIf(IsDBNull(rsMain.Rows(0)("BaseAmount").Value), 0, rsMain.Rows(0)("BaseAmount").Value)
-            ProvisionRate = IIf(IsDBNull(rsMain.Rows(0)("ProvisionRate").Value), 0, rsMain.Rows(0)("ProvisionRate").Value)
-            Provision = IIf(IsDBNull(rsMain.Rows(0)("Provision").Value), 0, rsMain.Rows(0)("Provision").Value)
-            GlPlAcRef = IIf(IsDBNull(rsMain.Rows(0)("GlPlAcRef").Value), 0, rsMain.Rows(0)("GlPlAcRef").Value)
-            Status = IIf(IsDBNull(rsMain.Rows(0)("Status").Value), 0, rsMain.Rows(0)("Status").Value)
-            ReversAmount = IIf(IsDBNull(rsMain.Rows(0)("ReversAmount").Value), 0, rsMain.Rows(0)("ReversAmount").Value)
-            LastDateofRevers = IIf(IsDBNull(rsMain.Rows(0)("LastDateofRevers").Value), System.DBNull.Value, rsMain.Rows(0)("LastDateofRevers").Value)
-            NetAmount = IIf(IsDBNull(rsMain.Rows(0)("NetAmount").Value), 0, rsMain.Rows(0)("NetAmount").Value)
-            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Operator").Value), 0, rsMain.Rows(0)("Operator").Value)
-            Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor").Value), 0, rsMain.Rows(0)("Supervisor").Value)
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto")), 0, rsMain.Rows(0)("Auto"))
+            Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno")), 0, rsMain.Rows(0)("Acno"))
+            DateofCalculation = IIf(IsDBNull(rsMain.Rows(0)("DateofCalculation")), System.DBNull.Value, rsMain.Rows(0)("DateofCalculation"))
+            NPACode = IIf(IsDBNull(rsMain.Rows(0)("NpaCode")), 0, rsMain.Rows(0)("NpaCode"))
+            NpaNature = IIf(IsDBNull(rsMain.Rows(0)("NpaNature")), 0, rsMain.Rows(0)("NpaNature"))
+            BaseAmount = IIf(IsDBNull(rsMain.Rows(0)("BaseAmount")), 0, rsMain.Rows(0)("BaseAmount"))
+            ProvisionRate = IIf(IsDBNull(rsMain.Rows(0)("ProvisionRate")), 0, rsMain.Rows(0)("ProvisionRate"))
+            Provision = IIf(IsDBNull(rsMain.Rows(0)("Provision")), 0, rsMain.Rows(0)("Provision"))
+            GlPlAcRef = IIf(IsDBNull(rsMain.Rows(0)("GlPlAcRef")), 0, rsMain.Rows(0)("GlPlAcRef"))
+            Status = IIf(IsDBNull(rsMain.Rows(0)("Status")), 0, rsMain.Rows(0)("Status"))
+            ReversAmount = IIf(IsDBNull(rsMain.Rows(0)("ReversAmount")), 0, rsMain.Rows(0)("ReversAmount"))
+            LastDateofRevers = IIf(IsDBNull(rsMain.Rows(0)("LastDateofRevers")), System.DBNull.Value, rsMain.Rows(0)("LastDateofRevers"))
+            NetAmount = IIf(IsDBNull(rsMain.Rows(0)("NetAmount")), 0, rsMain.Rows(0)("NetAmount"))
+            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Operator")), 0, rsMain.Rows(0)("Operator"))
+            Supervisor = IIf(IsDBNull(rsMain.Rows(0)("Supervisor")), 0, rsMain.Rows(0)("Supervisor"))
 
 
         Catch ex As Exception
@@ -237,42 +237,42 @@ Public Class bNpaProvisionMaster
     Private Sub FillRs()
 
         With rsMain
-            dr("Auto").Value = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
+            dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
 
-            dr("Acno").Value = IIf(Acno = 0, 0, Acno)
+            dr("Acno") = IIf(Acno = 0, 0, Acno)
 
             ' Written as it stands, so a DBNull loaded by FillProperties goes back as null.
-            dr("DateofCalculation").Value = DateofCalculation
+            dr("DateofCalculation") = DateofCalculation
 
             ' A zero code is written as 1, so 0 is never saved here. NpaNature and Status follow
             ' the same rule. Other amounts and keys store 0 as 0.
-            dr("NpaCode").Value = IIf(NPACode = 0, 1, NPACode)
+            dr("NpaCode") = IIf(NPACode = 0, 1, NPACode)
 
-            dr("NpaNature").Value = IIf(NpaNature = 0, 1, NpaNature)
+            dr("NpaNature") = IIf(NpaNature = 0, 1, NpaNature)
 
-            dr("BaseAmount").Value = IIf(BaseAmount = 0, 0, BaseAmount)
+            dr("BaseAmount") = IIf(BaseAmount = 0, 0, BaseAmount)
 
-            dr("ProvisionRate").Value = IIf(ProvisionRate = 0, 0, ProvisionRate)
+            dr("ProvisionRate") = IIf(ProvisionRate = 0, 0, ProvisionRate)
 
-            dr("Provision").Value = IIf(Provision = 0, 0, Provision)
+            dr("Provision") = IIf(Provision = 0, 0, Provision)
 
-            dr("GlPlAcRef").Value = IIf(GlPlAcRef = 0, 0, GlPlAcRef)
+            dr("GlPlAcRef") = IIf(GlPlAcRef = 0, 0, GlPlAcRef)
 
-            dr("Status").Value = IIf(Status = 0, 1, Status)
+            dr("Status") = IIf(Status = 0, 1, Status)
 
-            dr("ReversAmount").Value = IIf(ReversAmount = 0, 0, ReversAmount)
+            dr("ReversAmount") = IIf(ReversAmount = 0, 0, ReversAmount)
 
             ' Only Nothing becomes DBNull. A DBNull loaded by FillProperties passes through
             ' unchanged.
-            dr("LastDateofRevers").Value = IIf(IsNothing(LastDateofRevers), System.DBNull.Value, LastDateofRevers)
+            dr("LastDateofRevers") = IIf(IsNothing(LastDateofRevers), System.DBNull.Value, LastDateofRevers)
 
-            dr("NetAmount").Value = IIf(NetAmount = 0, 0, NetAmount)
+            dr("NetAmount") = IIf(NetAmount = 0, 0, NetAmount)
 
             ' Zero means no user is recorded, so the column is stored as null rather than 0.
             ' Supervisor follows the same rule.
-            dr("Operator").Value = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
+            dr("Operator") = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
 
-            dr("Supervisor").Value = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
+            dr("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
 
         End With
 

@@ -113,47 +113,47 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             ' instance can run only one calculation at a time.
             Do While iCount <= rsLocOCC.Rows.Count - 1
                 drOCC = rsLocOCC.Rows(iCount)
-                If CDate(drOCC("purchasedate").Value) <= CDate(pFromDt) Then
-                    mPostDate = drOCC("purchasedate").Value
+                If CDate(drOCC("purchasedate")) <= CDate(pFromDt) Then
+                    mPostDate = drOCC("purchasedate")
 
                     ' A day earns the purchase amount only when it falls before the received date
                     ' and after the last application date. A null date of either kind is taken as
                     ' pToDt.
                     For X1 = CDate(pFromDt).ToOADate To CDate(pToDt).ToOADate
-                        If CDate(IIf(IsDBNull(drOCC("RecDate").Value), CDate(pToDt), drOCC("RecDate").Value)) <= DateTime.FromOADate(X1) Then
+                        If CDate(IIf(IsDBNull(drOCC("RecDate")), CDate(pToDt), drOCC("RecDate"))) <= DateTime.FromOADate(X1) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
-                        ElseIf CDate(IIf(IsDBNull(drOCC("LastIntApplDate").Value), CDate(pToDt), drOCC("LastIntApplDate").Value)) >= DateTime.FromOADate(X1) Then
+                        ElseIf CDate(IIf(IsDBNull(drOCC("LastIntApplDate")), CDate(pToDt), drOCC("LastIntApplDate"))) >= DateTime.FromOADate(X1) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                         Else
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
-                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount").Value
+                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount")
                         End If
                     Next X1
                 Else
-                    X = DateDiff(DateInterval.Day, pFromDt, drOCC("purchasedate").Value)
+                    X = DateDiff(DateInterval.Day, pFromDt, drOCC("purchasedate"))
                     mPostDate = pFromDt
                     ' This loop writes the purchase date as zero, and the next loop writes it
                     ' again. The next loop must run second so that its value for that day stands.
-                    For X1 = CDate(pFromDt).ToOADate To CDate(drOCC("purchasedate").Value).ToOADate
+                    For X1 = CDate(pFromDt).ToOADate To CDate(drOCC("purchasedate")).ToOADate
                         vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = X1
                         vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                     Next X1
-                    For X1 = CDate(drOCC("purchasedate").Value).ToOADate To CDate(pToDt).ToOADate
-                        If CDate(drOCC("RecDate").Value) >= CDate(pToDt) Then
+                    For X1 = CDate(drOCC("purchasedate")).ToOADate To CDate(pToDt).ToOADate
+                        If CDate(drOCC("RecDate")) >= CDate(pToDt) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                         Else
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
-                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount").Value
+                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount")
                         End If
                     Next X1
                 End If
 
                 Call fCalcIntAmt()
 
-                Call PrintHeader(drOCC("Number").Value, drOCC("Type").Value, drOCC("Year").Value)
+                Call PrintHeader(drOCC("Number"), drOCC("Type"), drOCC("Year"))
                 Call sPrintDailyInt()
 
                 iCount = iCount + 1
@@ -215,8 +215,8 @@ Public Class bOCCOBCIntAppl : Inherits BusinessCommon
             vIntTbl = dOCCInt.FindIntRateInPrd(pFromDt, pToDt, EnumClass.EnOCCOBCBaseType.enIntReceivable)
 
             For Each drLoc In vIntTbl.Rows
-                vCurrDt = drLoc("EffectiveDate").Value
-                vIntRate(Month(vCurrDt), Day(vCurrDt)) = drLoc("IntRate").Value
+                vCurrDt = drLoc("EffectiveDate")
+                vIntRate(Month(vCurrDt), Day(vCurrDt)) = drLoc("IntRate")
             Next
 
             For vCurrDt = CDate(pFromDt).ToOADate To CDate(pToDt).ToOADate
@@ -739,44 +739,44 @@ ExitSub:
             iCount = 0
             Do While iCount <= rsOCC.Rows.Count - 1
                 drOCC = rsOCC.Rows(iCount)
-                If CDate(drOCC("purchasedate").Value) <= CDate(pForDt) Then
-                    vLastPstDt = drOCC("LastIntApplDate").Value
-                    mPostDate = drOCC("purchasedate").Value
+                If CDate(drOCC("purchasedate")) <= CDate(pForDt) Then
+                    vLastPstDt = drOCC("LastIntApplDate")
+                    mPostDate = drOCC("purchasedate")
                     ' The last application day itself earns nothing, nor does any day after
                     ' OrgDueDate. Days after the received date also earn nothing, but unlike
                     ' PrdInterestCalc the received date itself still earns, because the test here
                     ' is strict.
                     For X1 = CDate(vLastPstDt).ToOADate To CDate(pForDt).ToOADate
-                        If CDate(IIf(IsDBNull(drOCC("RecDate").Value), CDate(pForDt), drOCC("RecDate").Value)) < DateTime.FromOADate(X1) Then
+                        If CDate(IIf(IsDBNull(drOCC("RecDate")), CDate(pForDt), drOCC("RecDate"))) < DateTime.FromOADate(X1) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
-                        ElseIf CDate(IIf(IsDBNull(drOCC("LastIntApplDate").Value), CDate(pForDt), drOCC("LastIntApplDate").Value)) >= DateTime.FromOADate(X1) Or _
-                            CDate(IIf(IsDBNull(drOCC("OrgDueDate").Value), CDate(pForDt), drOCC("OrgDueDate").Value)) < DateTime.FromOADate(X1) Then
+                        ElseIf CDate(IIf(IsDBNull(drOCC("LastIntApplDate")), CDate(pForDt), drOCC("LastIntApplDate"))) >= DateTime.FromOADate(X1) Or _
+                            CDate(IIf(IsDBNull(drOCC("OrgDueDate")), CDate(pForDt), drOCC("OrgDueDate"))) < DateTime.FromOADate(X1) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                         Else
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
-                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount").Value
+                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount")
                             barr2 = barr2 + 1
                         End If
                     Next X1
                 Else
-                    vLastPstDt = drOCC("LastIntApplDate").Value
-                    X = DateDiff(DateInterval.Day, vLastPstDt, drOCC("purchasedate").Value)
+                    vLastPstDt = drOCC("LastIntApplDate")
+                    X = DateDiff(DateInterval.Day, vLastPstDt, drOCC("purchasedate"))
                     mPostDate = vLastPstDt
                     ' This loop writes the purchase date as zero, and the next loop writes it
                     ' again. The next loop must run second so that its value for that day stands.
-                    For X1 = CDate(vLastPstDt).ToOADate To CDate(drOCC("purchasedate").Value).ToOADate
+                    For X1 = CDate(vLastPstDt).ToOADate To CDate(drOCC("purchasedate")).ToOADate
                         vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = X1
                         vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                     Next X1
-                    For X1 = CDate(drOCC("purchasedate").Value).ToOADate To CDate(pForDt).ToOADate
-                        If CDate(drOCC("RecDate").Value) >= CDate(pForDt) Then
+                    For X1 = CDate(drOCC("purchasedate")).ToOADate To CDate(pForDt).ToOADate
+                        If CDate(drOCC("RecDate")) >= CDate(pForDt) Then
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
                             vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = 0
                         Else
                             vForDt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = DateTime.FromOADate(X1)
-                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount").Value
+                            vPurAmt(Month(DateTime.FromOADate(X1)), Day(DateTime.FromOADate(X1))) = drOCC("purchaseamount")
                         End If
                     Next X1
                 End If
@@ -785,7 +785,7 @@ ExitSub:
                 IntToDate = pForDt
                 Call fCalcIntAmt()
                 If pCreateFile = True Then
-                    Call PrintHeader(drOCC("Number").Value, drOCC("Type").Value, drOCC("Year").Value)
+                    Call PrintHeader(drOCC("Number"), drOCC("Type"), drOCC("Year"))
                     Call sPrintDailyInt()
                 End If
                 If pApplyInt = True Then
@@ -795,7 +795,7 @@ ExitSub:
                     If vIntAmt > 0.0 Then
                         ' Dates and amounts on the row are updated only after the posting
                         ' succeeds. A failed posting leaves the bill's dates unchanged.
-                        If PostIntAcEntry(vIntAmt <> 0.0, drOCC("Number").Value, drOCC("Year").Value, drOCC("Type").Value, BranchCode, pForDt) Then
+                        If PostIntAcEntry(vIntAmt <> 0.0, drOCC("Number"), drOCC("Year"), drOCC("Type"), BranchCode, pForDt) Then
                             If UpdateIntApplDtAmt(vIntAmt, pForDt, barr2) Then
                             End If
                         Else
@@ -836,7 +836,7 @@ ExitSub:
 
             Dim vXDt As Integer
             ' The bill is not due yet when its next application date is today or later.
-            If CDate(drOCC("NextIntAppldate").Value) >= CDate(pForDt) Then Exit Function
+            If CDate(drOCC("NextIntAppldate")) >= CDate(pForDt) Then Exit Function
 
             BParameters = New bBankParameters
 
@@ -846,11 +846,11 @@ ExitSub:
             ' culture, so it depends on a culture that reads the day first.
             vIntToDate = LDay(vPrd) & "/" & Month(CDate(pForDt)) & "/" & Year(CDate(pForDt))
             ' check whether the current date is last date in the period
-            If drOCC("InterestPrd").Value = 3 Then
-                If CDate(pForDt) = CDate(vIntToDate) Then vIntFromDate = drOCC("NextIntAppldate").Value
-            ElseIf drOCC("InterestPrd").Value = 4 Then
+            If drOCC("InterestPrd") = 3 Then
+                If CDate(pForDt) = CDate(vIntToDate) Then vIntFromDate = drOCC("NextIntAppldate")
+            ElseIf drOCC("InterestPrd") = 4 Then
                 vIntToDate = BParameters.QuarterEndingDate
-                If CDate(vIntToDate) = CDate(pForDt) Then vIntFromDate = drOCC("NextIntAppldate").Value
+                If CDate(vIntToDate) = CDate(pForDt) Then vIntFromDate = drOCC("NextIntAppldate")
             End If
 
             For vXDt = CDate(vIntFromDate).ToOADate To CDate(vIntToDate).ToOADate Step 1
@@ -867,7 +867,7 @@ ExitSub:
             If pApplyInt = True Then
                 vIntAmt = fTotalIntForPrd()
                 If vIntAmt > 0.0 Then
-                    If PostIntAcEntry(vIntAmt <> 0.0, drOCC("Number").Value, drOCC("Year").Value, drOCC("Type").Value, BranchCode, pForDt) Then
+                    If PostIntAcEntry(vIntAmt <> 0.0, drOCC("Number"), drOCC("Year"), drOCC("Type"), BranchCode, pForDt) Then
                         If UpdateIntApplDtAmt(vIntAmt, pForDt, barr2) Then
                         End If
                     Else
@@ -903,10 +903,10 @@ ExitSub:
             Do While iCount <= rsOCC.Rows.Count - 1
                 drOCC = rsOCC.Rows(iCount)
 
-                If (drOCC("ispurchased").Value = 1) And (Year(CDate(pWorkDate)) <= drOCC("OCCYear").Value) Then
+                If (drOCC("ispurchased") = 1) And (Year(CDate(pWorkDate)) <= drOCC("OCCYear")) Then
 
-                ElseIf ((drOCC("IsReserveForNxtYear").Value = 1) Or (drOCC("InterestPrd").Value = 0)) Then
-                    fYearBeginReverse = bOCCOBCInt.fReverseForPreMatRec(drOCC("BranchCode").Value, drOCC("Acno").Value, drOCC("BillCtrlType").Value, drOCC("BaseType").Value, drOCC("IntReserveForNxtYear").Value)
+                ElseIf ((drOCC("IsReserveForNxtYear") = 1) Or (drOCC("InterestPrd") = 0)) Then
+                    fYearBeginReverse = bOCCOBCInt.fReverseForPreMatRec(drOCC("BranchCode"), drOCC("Acno"), drOCC("BillCtrlType"), drOCC("BaseType"), drOCC("IntReserveForNxtYear"))
                 End If
                 iCount = iCount + 1
             Loop
@@ -916,10 +916,10 @@ ExitSub:
             rsOBC = dOCCInt.fGetOBCRecToReverse()
             For Each drLocOBC In rsOBC.Rows
 
-                If (drLocOBC("ispurchased").Value = 1) And (Year(CDate(pWorkDate)) <= drLocOBC("OCCYear").Value) Then
+                If (drLocOBC("ispurchased") = 1) And (Year(CDate(pWorkDate)) <= drLocOBC("OCCYear")) Then
 
-                ElseIf ((drLocOBC("IsReserveForNxtYear").Value = 1) Or (drLocOBC("InterestPrd").Value = 0)) Then
-                    fYearBeginReverse = bOCCOBCInt.fReverseForPreMatRec(drLocOBC("BranchCode").Value, drLocOBC("Acno").Value, drLocOBC("BillCtrlType").Value, drLocOBC("BaseType").Value, drLocOBC("IntReserveForNxtYear").Value)
+                ElseIf ((drLocOBC("IsReserveForNxtYear") = 1) Or (drLocOBC("InterestPrd") = 0)) Then
+                    fYearBeginReverse = bOCCOBCInt.fReverseForPreMatRec(drLocOBC("BranchCode"), drLocOBC("Acno"), drLocOBC("BillCtrlType"), drLocOBC("BaseType"), drLocOBC("IntReserveForNxtYear"))
                 End If
             Next
             rsOBC = Nothing
@@ -1008,34 +1008,34 @@ ExitSub:
 
         Try
             UpdateIntApplDtAmt = True
-            If drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.Monthly Then
-                drOCC("AppliedInterest").Value = IIf(IsDBNull(drOCC("AppliedInterest").Value), 0, drOCC("AppliedInterest").Value) + pIntAmt
-                drOCC("LastIntApplFromDate").Value = drOCC("LastIntApplDate").Value
-                drOCC("NoOfDays").Value = vValidDays
-                drOCC("LastIntApplAmt").Value = pIntAmt
-                drOCC("LastIntApplDate").Value = pIntApplDt
-                If pIntApplDt = drOCC("OrgDueDate").Value Then ' Fixing datewise Monthly Int Posting cycle, based on OD/QD due date
+            If drOCC("InterestPrd") = EnumClass.OCCOBCIntPrd.Monthly Then
+                drOCC("AppliedInterest") = IIf(IsDBNull(drOCC("AppliedInterest")), 0, drOCC("AppliedInterest")) + pIntAmt
+                drOCC("LastIntApplFromDate") = drOCC("LastIntApplDate")
+                drOCC("NoOfDays") = vValidDays
+                drOCC("LastIntApplAmt") = pIntAmt
+                drOCC("LastIntApplDate") = pIntApplDt
+                If pIntApplDt = drOCC("OrgDueDate") Then ' Fixing datewise Monthly Int Posting cycle, based on OD/QD due date
                 Else
                     ' The next date is the date two months on, less the day-of-month of the date
                     ' one month on. It is then capped at OrgDueDate.
-                    drOCC("NextIntAppldate").Value = DateTime.FromOADate(DateAdd(DateInterval.Month, 2, CDate(pIntApplDt)).ToOADate - CDate(Format(DateAdd(DateInterval.Month, 1, CDate(pIntApplDt)), "dd")).ToOADate)
+                    drOCC("NextIntAppldate") = DateTime.FromOADate(DateAdd(DateInterval.Month, 2, CDate(pIntApplDt)).ToOADate - CDate(Format(DateAdd(DateInterval.Month, 1, CDate(pIntApplDt)), "dd")).ToOADate)
                 End If
-                If drOCC("NextIntAppldate").Value > drOCC("OrgDueDate").Value Then
-                    drOCC("NextIntAppldate").Value = drOCC("OrgDueDate").Value
+                If drOCC("NextIntAppldate") > drOCC("OrgDueDate") Then
+                    drOCC("NextIntAppldate") = drOCC("OrgDueDate")
                 End If
 
-            ElseIf drOCC("InterestPrd").Value = EnumClass.OCCOBCIntPrd.Quarterly Then
-                drOCC("AppliedInterest").Value = pIntAmt
-                drOCC("LastIntApplDate").Value = pIntApplDt
-                If pIntApplDt = drOCC("OrgDueDate").Value Then ' Fixing datewise Monthly Int Posting cycle, based on OD/QD due date
+            ElseIf drOCC("InterestPrd") = EnumClass.OCCOBCIntPrd.Quarterly Then
+                drOCC("AppliedInterest") = pIntAmt
+                drOCC("LastIntApplDate") = pIntApplDt
+                If pIntApplDt = drOCC("OrgDueDate") Then ' Fixing datewise Monthly Int Posting cycle, based on OD/QD due date
                 Else
                     ' The next date is the date three months on, less that date's own
                     ' day-of-month, plus one.
-                    drOCC("NextIntAppldate").Value = DateTime.FromOADate(DateAdd(DateInterval.Month, 3, CDate(pIntApplDt)).ToOADate - CDate(Format(DateAdd(DateInterval.Month, 3, CDate(pIntApplDt)), "dd")).ToOADate + 1)
+                    drOCC("NextIntAppldate") = DateTime.FromOADate(DateAdd(DateInterval.Month, 3, CDate(pIntApplDt)).ToOADate - CDate(Format(DateAdd(DateInterval.Month, 3, CDate(pIntApplDt)), "dd")).ToOADate + 1)
                 End If
                 ' Capped at the bill's term end, taken from purchasedate and Days.
-                If drOCC("NextIntAppldate").Value > drOCC("purchasedate").Value + drOCC("Days").Value Then
-                    drOCC("NextIntAppldate").Value = drOCC("purchasedate").Value + drOCC("Days").Value
+                If drOCC("NextIntAppldate") > drOCC("purchasedate") + drOCC("Days") Then
+                    drOCC("NextIntAppldate") = drOCC("purchasedate") + drOCC("Days")
                 End If
             End If
         Catch ex As Exception
@@ -1072,8 +1072,8 @@ ExitSub:
             bBillCtrlBr.GetRecord(pBrCode, pBillType)
             rsBctrl = dBillCtrl.GetRecForBaseAndCallingCode(pBaseType, bBillCtrlBr.callingCode, "")
             ' Expects at least one bills control row for the base type and calling code.
-            L_IntRecPLAcno = rsBctrl.Rows(0).Item("interestrecplac").Value
-            pIntRecGlAc = rsBctrl.Rows(0).Item("IntReceivable").Value
+            L_IntRecPLAcno = rsBctrl.Rows(0).Item("interestrecplac")
+            pIntRecGlAc = rsBctrl.Rows(0).Item("IntReceivable")
 
             If IsDBNull(L_IntRecPLAcno) Or (L_IntRecPLAcno = 0) Then Exit Function
 

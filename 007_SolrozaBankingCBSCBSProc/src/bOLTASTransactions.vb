@@ -307,39 +307,39 @@ Public Class bOLTASTransactions
 
             ' Auto is loaded here, but FillRs never writes it back, so it is read-only as far as
             ' this class is concerned.
-            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto").Value), 0, rsMain.Rows(0).Item("Auto").Value)
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode").Value), 0, rsMain.Rows(0).Item("BranchCode").Value)
-            TransNo = IIf(IsDBNull(rsMain.Rows(0).Item("TransNo").Value), 0, rsMain.Rows(0).Item("TransNo").Value)
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Auto")), 0, rsMain.Rows(0).Item("Auto"))
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode")), 0, rsMain.Rows(0).Item("BranchCode"))
+            TransNo = IIf(IsDBNull(rsMain.Rows(0).Item("TransNo")), 0, rsMain.Rows(0).Item("TransNo"))
             ' TransDate is untyped, so it can hold DBNull.Value. FillRs writes it back unchanged,
             ' which lets a NULL date survive a load and save.
-            TransDate = IIf(IsDBNull(rsMain.Rows(0).Item("TransDate").Value), DBNull.Value, rsMain.Rows(0).Item("TransDate").Value)
-            BenfAcno = IIf(IsDBNull(rsMain.Rows(0).Item("BenfAcno").Value), 0, rsMain.Rows(0).Item("BenfAcno").Value)
-            PartyName = IIf(IsDBNull(rsMain.Rows(0).Item("PartyName").Value), "", rsMain.Rows(0).Item("PartyName").Value)
-            AssessmentYear = IIf(IsDBNull(rsMain.Rows(0).Item("AssessmentYear").Value), 0, rsMain.Rows(0).Item("AssessmentYear").Value)
-            Address1 = IIf(IsDBNull(rsMain.Rows(0).Item("Address1").Value), "", rsMain.Rows(0).Item("Address1").Value)
-            Address2 = IIf(IsDBNull(rsMain.Rows(0).Item("Address2").Value), "", rsMain.Rows(0).Item("Address2").Value)
-            Address3 = IIf(IsDBNull(rsMain.Rows(0).Item("Address3").Value), "", rsMain.Rows(0).Item("Address3").Value)
-            Address4 = IIf(IsDBNull(rsMain.Rows(0).Item("Address4").Value), "", rsMain.Rows(0).Item("Address4").Value)
-            Address5 = IIf(IsDBNull(rsMain.Rows(0).Item("Address5").Value), "", rsMain.Rows(0).Item("Address5").Value)
-            State = IIf(IsDBNull(rsMain.Rows(0).Item("State").Value), 0, rsMain.Rows(0).Item("State").Value)
-            PinCode = IIf(IsDBNull(rsMain.Rows(0).Item("PinCode").Value), 0, rsMain.Rows(0).Item("PinCode").Value)
-            MinorHead = IIf(IsDBNull(rsMain.Rows(0).Item("MinorHead").Value), 0, rsMain.Rows(0).Item("MinorHead").Value)
-            PayNature = IIf(IsDBNull(rsMain.Rows(0).Item("PayNature").Value), "", rsMain.Rows(0).Item("PayNature").Value)
-            BaseTax = IIf(IsDBNull(rsMain.Rows(0).Item("BaseTax").Value), 0, rsMain.Rows(0).Item("BaseTax").Value)
-            SurCharge = IIf(IsDBNull(rsMain.Rows(0).Item("SurCharge").Value), 0, rsMain.Rows(0).Item("SurCharge").Value)
-            PayCode1 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode1").Value), "", rsMain.Rows(0).Item("PayCode1").Value)
-            PayCode2 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode2").Value), "", rsMain.Rows(0).Item("PayCode2").Value)
-            PayCode3 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode3").Value), "", rsMain.Rows(0).Item("PayCode3").Value)
-            Amount1 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount1").Value), 0, rsMain.Rows(0).Item("Amount1").Value)
-            Amount2 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount2").Value), 0, rsMain.Rows(0).Item("Amount2").Value)
-            Amount3 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount3").Value), 0, rsMain.Rows(0).Item("Amount3").Value)
-            BranchScrollId = IIf(IsDBNull(rsMain.Rows(0).Item("BranchScrollId").Value), "", rsMain.Rows(0).Item("BranchScrollId").Value)
-            Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised").Value), 0, rsMain.Rows(0).Item("Authorised").Value)
-            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status").Value), 0, rsMain.Rows(0).Item("Status").Value)
-            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator").Value), 0, rsMain.Rows(0).Item("Operator").Value)
-            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor").Value), 0, rsMain.Rows(0).Item("Supervisor").Value)
-            EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode").Value), 0, rsMain.Rows(0).Item("EntryNode").Value)
-            AuthorisationNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthorisationNode").Value), 0, rsMain.Rows(0).Item("AuthorisationNode").Value)
+            TransDate = IIf(IsDBNull(rsMain.Rows(0).Item("TransDate")), DBNull.Value, rsMain.Rows(0).Item("TransDate"))
+            BenfAcno = IIf(IsDBNull(rsMain.Rows(0).Item("BenfAcno")), 0, rsMain.Rows(0).Item("BenfAcno"))
+            PartyName = IIf(IsDBNull(rsMain.Rows(0).Item("PartyName")), "", rsMain.Rows(0).Item("PartyName"))
+            AssessmentYear = IIf(IsDBNull(rsMain.Rows(0).Item("AssessmentYear")), 0, rsMain.Rows(0).Item("AssessmentYear"))
+            Address1 = IIf(IsDBNull(rsMain.Rows(0).Item("Address1")), "", rsMain.Rows(0).Item("Address1"))
+            Address2 = IIf(IsDBNull(rsMain.Rows(0).Item("Address2")), "", rsMain.Rows(0).Item("Address2"))
+            Address3 = IIf(IsDBNull(rsMain.Rows(0).Item("Address3")), "", rsMain.Rows(0).Item("Address3"))
+            Address4 = IIf(IsDBNull(rsMain.Rows(0).Item("Address4")), "", rsMain.Rows(0).Item("Address4"))
+            Address5 = IIf(IsDBNull(rsMain.Rows(0).Item("Address5")), "", rsMain.Rows(0).Item("Address5"))
+            State = IIf(IsDBNull(rsMain.Rows(0).Item("State")), 0, rsMain.Rows(0).Item("State"))
+            PinCode = IIf(IsDBNull(rsMain.Rows(0).Item("PinCode")), 0, rsMain.Rows(0).Item("PinCode"))
+            MinorHead = IIf(IsDBNull(rsMain.Rows(0).Item("MinorHead")), 0, rsMain.Rows(0).Item("MinorHead"))
+            PayNature = IIf(IsDBNull(rsMain.Rows(0).Item("PayNature")), "", rsMain.Rows(0).Item("PayNature"))
+            BaseTax = IIf(IsDBNull(rsMain.Rows(0).Item("BaseTax")), 0, rsMain.Rows(0).Item("BaseTax"))
+            SurCharge = IIf(IsDBNull(rsMain.Rows(0).Item("SurCharge")), 0, rsMain.Rows(0).Item("SurCharge"))
+            PayCode1 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode1")), "", rsMain.Rows(0).Item("PayCode1"))
+            PayCode2 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode2")), "", rsMain.Rows(0).Item("PayCode2"))
+            PayCode3 = IIf(IsDBNull(rsMain.Rows(0).Item("PayCode3")), "", rsMain.Rows(0).Item("PayCode3"))
+            Amount1 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount1")), 0, rsMain.Rows(0).Item("Amount1"))
+            Amount2 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount2")), 0, rsMain.Rows(0).Item("Amount2"))
+            Amount3 = IIf(IsDBNull(rsMain.Rows(0).Item("Amount3")), 0, rsMain.Rows(0).Item("Amount3"))
+            BranchScrollId = IIf(IsDBNull(rsMain.Rows(0).Item("BranchScrollId")), "", rsMain.Rows(0).Item("BranchScrollId"))
+            Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
+            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
+            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator")), 0, rsMain.Rows(0).Item("Operator"))
+            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor")), 0, rsMain.Rows(0).Item("Supervisor"))
+            EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode")), 0, rsMain.Rows(0).Item("EntryNode"))
+            AuthorisationNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthorisationNode")), 0, rsMain.Rows(0).Item("AuthorisationNode"))
         Catch Ex
             Throw LANVOVEXError(Ex, "FillProperties", g_modName)
         End Try
@@ -356,37 +356,37 @@ Public Class bOLTASTransactions
 
             ' BranchCode, TransNo, the tax and amount columns, Authorised and Status are written
             ' as they are. Their 0 is stored as 0, never as NULL.
-            dr.Item("BranchCode").Value = BranchCode
-            dr.Item("TransNo").Value = TransNo
-            dr.Item("TransDate").Value = TransDate
-            dr.Item("BenfAcno").Value = IIf(BenfAcno = 0, DBNull.Value, BenfAcno)
-            dr.Item("PartyName").Value = IIf(PartyName = "", DBNull.Value, PartyName)
-            dr.Item("AssessmentYear").Value = IIf(AssessmentYear = 0, DBNull.Value, AssessmentYear)
-            dr.Item("Address1").Value = IIf(Address1 = "", DBNull.Value, Address1)
-            dr.Item("Address2").Value = IIf(Address2 = "", DBNull.Value, Address2)
-            dr.Item("Address3").Value = IIf(Address3 = "", DBNull.Value, Address3)
-            dr.Item("Address4").Value = IIf(Address4 = "", DBNull.Value, Address4)
-            dr.Item("Address5").Value = IIf(Address5 = "", DBNull.Value, Address5)
-            dr.Item("State").Value = IIf(State = 0, DBNull.Value, State)
-            dr.Item("PinCode").Value = IIf(PinCode = 0, DBNull.Value, PinCode)
-            dr.Item("MinorHead").Value = IIf(MinorHead = 0, DBNull.Value, MinorHead)
-            dr.Item("PayNature").Value = IIf(PayNature = "", DBNull.Value, PayNature)
+            dr.Item("BranchCode") = BranchCode
+            dr.Item("TransNo") = TransNo
+            dr.Item("TransDate") = TransDate
+            dr.Item("BenfAcno") = IIf(BenfAcno = 0, DBNull.Value, BenfAcno)
+            dr.Item("PartyName") = IIf(PartyName = "", DBNull.Value, PartyName)
+            dr.Item("AssessmentYear") = IIf(AssessmentYear = 0, DBNull.Value, AssessmentYear)
+            dr.Item("Address1") = IIf(Address1 = "", DBNull.Value, Address1)
+            dr.Item("Address2") = IIf(Address2 = "", DBNull.Value, Address2)
+            dr.Item("Address3") = IIf(Address3 = "", DBNull.Value, Address3)
+            dr.Item("Address4") = IIf(Address4 = "", DBNull.Value, Address4)
+            dr.Item("Address5") = IIf(Address5 = "", DBNull.Value, Address5)
+            dr.Item("State") = IIf(State = 0, DBNull.Value, State)
+            dr.Item("PinCode") = IIf(PinCode = 0, DBNull.Value, PinCode)
+            dr.Item("MinorHead") = IIf(MinorHead = 0, DBNull.Value, MinorHead)
+            dr.Item("PayNature") = IIf(PayNature = "", DBNull.Value, PayNature)
             ' BaseTax and SurCharge are stored separately. No total is worked out here.
-            dr.Item("BaseTax").Value = BaseTax
-            dr.Item("SurCharge").Value = SurCharge
-            dr.Item("PayCode1").Value = IIf(PayCode1 = "", DBNull.Value, PayCode1)
-            dr.Item("PayCode2").Value = IIf(PayCode2 = "", DBNull.Value, PayCode2)
-            dr.Item("PayCode3").Value = IIf(PayCode3 = "", DBNull.Value, PayCode3)
-            dr.Item("Amount1").Value = Amount1
-            dr.Item("Amount2").Value = Amount2
-            dr.Item("Amount3").Value = Amount3
-            dr.Item("BranchScrollId").Value = IIf(BranchScrollId = "", DBNull.Value, BranchScrollId)
-            dr.Item("Authorised").Value = Authorised
-            dr.Item("Status").Value = Status
-            dr.Item("Operator").Value = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
-            dr.Item("Supervisor").Value = IIf(Supervisor = 0, DBNull.Value, Supervisor)
-            dr.Item("EntryNode").Value = IIf(EntryNode = 0, DBNull.Value, EntryNode)
-            dr.Item("AuthorisationNode").Value = IIf(AuthorisationNode = 0, DBNull.Value, AuthorisationNode)
+            dr.Item("BaseTax") = BaseTax
+            dr.Item("SurCharge") = SurCharge
+            dr.Item("PayCode1") = IIf(PayCode1 = "", DBNull.Value, PayCode1)
+            dr.Item("PayCode2") = IIf(PayCode2 = "", DBNull.Value, PayCode2)
+            dr.Item("PayCode3") = IIf(PayCode3 = "", DBNull.Value, PayCode3)
+            dr.Item("Amount1") = Amount1
+            dr.Item("Amount2") = Amount2
+            dr.Item("Amount3") = Amount3
+            dr.Item("BranchScrollId") = IIf(BranchScrollId = "", DBNull.Value, BranchScrollId)
+            dr.Item("Authorised") = Authorised
+            dr.Item("Status") = Status
+            dr.Item("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
+            dr.Item("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
+            dr.Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
+            dr.Item("AuthorisationNode") = IIf(AuthorisationNode = 0, DBNull.Value, AuthorisationNode)
         Catch Ex
             Throw LANVOVEXError(Ex, "FillRs", g_modName)
         End Try

@@ -515,7 +515,7 @@ Public Class bPRTProcess
                 ' With SubDet 1, the surety rows for this record's mcode are loaded into SubRs for
                 ' the LODINSTNOTPAID fill. Otherwise SubRs keeps whatever it held before.
                 If SubDet = 1 Then
-                    SubRs = mDataProcess.GetSurety(drrow("mcode").Value)
+                    SubRs = mDataProcess.GetSurety(drrow("mcode"))
                 End If
 
                 ' A fresh handle for each record. It is closed at Final, which both the normal
@@ -531,7 +531,7 @@ Public Class bPRTProcess
                         ' fields keep whatever an earlier general-advice call on this instance
                         ' set. On a fresh instance both are 0, and no line falls inside the block.
                         If intLinesPrinted > intStartTrnLine And intLinesPrinted <= intDetailsLines + intStartTrnLine Then
-                            acno = drrow("AcNo").Value
+                            acno = drrow("AcNo")
                             ' Rows must arrive grouped by AcNo. The same template line is printed
                             ' once for each consecutive row carrying the current account number,
                             ' and ii advances through that group.

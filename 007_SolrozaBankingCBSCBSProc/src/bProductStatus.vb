@@ -122,16 +122,16 @@ Public Class bProductStatus
     ''' </summary>
     Private Sub FillProperties()
         Try
-            code = IIf(IsDBNull(rsMain.Rows(0).Item("Code").Value), 0, rsMain.Rows(0).Item("Code").Value)
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode").Value), 0, rsMain.Rows(0).Item("BranchCode").Value)
-            Applicable = IIf(IsDBNull(rsMain.Rows(0).Item("Applicable").Value), 0, rsMain.Rows(0).Item("Applicable").Value)
-            Dayend = IIf(IsDBNull(rsMain.Rows(0).Item("Dayend").Value), 0, rsMain.Rows(0).Item("Dayend").Value)
-            DayendDate = IIf(IsDBNull(rsMain.Rows(0).Item("DayendDate").Value), DBNull.Value, rsMain.Rows(0).Item("DayendDate").Value)
-            DayEndNode = IIf(IsDBNull(rsMain.Rows(0).Item("DayEndNode").Value), 0, rsMain.Rows(0).Item("DayEndNode").Value)
-            DayEndUserID = IIf(IsDBNull(rsMain.Rows(0).Item("DayEndUserID").Value), "", rsMain.Rows(0).Item("DayEndUserID").Value)
-            DayBegin = IIf(IsDBNull(rsMain.Rows(0).Item("DayBegin").Value), 0, rsMain.Rows(0).Item("DayBegin").Value)
-            DayBeginDate = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginDate").Value), DBNull.Value, rsMain.Rows(0).Item("DayBeginDate").Value)
-            DayBeginUserID = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginUserID").Value), "", rsMain.Rows(0).Item("DayBeginUserID").Value)
+            code = IIf(IsDBNull(rsMain.Rows(0).Item("Code")), 0, rsMain.Rows(0).Item("Code"))
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode")), 0, rsMain.Rows(0).Item("BranchCode"))
+            Applicable = IIf(IsDBNull(rsMain.Rows(0).Item("Applicable")), 0, rsMain.Rows(0).Item("Applicable"))
+            Dayend = IIf(IsDBNull(rsMain.Rows(0).Item("Dayend")), 0, rsMain.Rows(0).Item("Dayend"))
+            DayendDate = IIf(IsDBNull(rsMain.Rows(0).Item("DayendDate")), DBNull.Value, rsMain.Rows(0).Item("DayendDate"))
+            DayEndNode = IIf(IsDBNull(rsMain.Rows(0).Item("DayEndNode")), 0, rsMain.Rows(0).Item("DayEndNode"))
+            DayEndUserID = IIf(IsDBNull(rsMain.Rows(0).Item("DayEndUserID")), "", rsMain.Rows(0).Item("DayEndUserID"))
+            DayBegin = IIf(IsDBNull(rsMain.Rows(0).Item("DayBegin")), 0, rsMain.Rows(0).Item("DayBegin"))
+            DayBeginDate = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginDate")), DBNull.Value, rsMain.Rows(0).Item("DayBeginDate"))
+            DayBeginUserID = IIf(IsDBNull(rsMain.Rows(0).Item("DayBeginUserID")), "", rsMain.Rows(0).Item("DayBeginUserID"))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
@@ -147,16 +147,16 @@ Public Class bProductStatus
             ' Always targets the first row of rsMain.
             dr = rsMain.Rows(0)
 
-            dr.Item("Code").Value = code
-            dr.Item("BranchCode").Value = BranchCode
-            dr.Item("Applicable").Value = Applicable
-            dr.Item("Dayend").Value = IIf(Dayend = 0, DBNull.Value, Dayend)
-            dr.Item("DayendDate").Value = DayendDate
-            dr.Item("DayEndNode").Value = IIf(DayEndNode = 0, DBNull.Value, DayEndNode)
-            dr.Item("DayEndUserID").Value = IIf(DayEndUserID = "", DBNull.Value, DayEndUserID)
-            dr.Item("DayBegin").Value = IIf(DayBegin = 0, DBNull.Value, DayBegin)
-            dr.Item("DayBeginDate").Value = DayBeginDate
-            dr.Item("DayBeginUserID").Value = IIf(DayBeginUserID = "", DBNull.Value, DayBeginUserID)
+            dr.Item("Code") = code
+            dr.Item("BranchCode") = BranchCode
+            dr.Item("Applicable") = Applicable
+            dr.Item("Dayend") = IIf(Dayend = 0, DBNull.Value, Dayend)
+            dr.Item("DayendDate") = DayendDate
+            dr.Item("DayEndNode") = IIf(DayEndNode = 0, DBNull.Value, DayEndNode)
+            dr.Item("DayEndUserID") = IIf(DayEndUserID = "", DBNull.Value, DayEndUserID)
+            dr.Item("DayBegin") = IIf(DayBegin = 0, DBNull.Value, DayBegin)
+            dr.Item("DayBeginDate") = DayBeginDate
+            dr.Item("DayBeginUserID") = IIf(DayBeginUserID = "", DBNull.Value, DayBeginUserID)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try

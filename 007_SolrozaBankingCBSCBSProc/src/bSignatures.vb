@@ -350,13 +350,13 @@ Public Class bSignatures
 			Dim saveImage As Object
 			i = 0
 			If ImageType = 1 Then
-				If IsDBNull(rsMain.Rows(CInt(0)).Item("sign").Value) Then
+				If IsDBNull(rsMain.Rows(CInt(0)).Item("sign")) Then
 					myImage = DBNull.Value
 					Exit Sub
 				End If
 				imageSize = rsMain.Rows(CInt(0)).Item("sign").ActualSize
 			ElseIf ImageType = 2 Then
-				If IsDBNull(rsMain.Rows(CInt(0)).Item("photo").Value) Then
+				If IsDBNull(rsMain.Rows(CInt(0)).Item("photo")) Then
 					myImage = DBNull.Value
 					Exit Sub
 				End If

@@ -302,31 +302,31 @@ Public Class bTrnClearingAscii
         Try
             ' Reads row 0 of the loaded table, so at least one row must be present. DBNull becomes
             ' 0 or "", while the two dates keep DBNull.
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode").Value), 0, rsMain.Rows(0).Item("BranchCode").Value)
-            BatchID = IIf(IsDBNull(rsMain.Rows(0).Item("BatchId").Value), 0, rsMain.Rows(0).Item("BatchId").Value)
-            BatchSrNo = IIf(IsDBNull(rsMain.Rows(0).Item("BatchSrNo").Value), 0, rsMain.Rows(0).Item("BatchSrNo").Value)
-            Acno = IIf(IsDBNull(rsMain.Rows(0).Item("Acno").Value), 0, rsMain.Rows(0).Item("Acno").Value)
-            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate").Value), System.DBNull.Value, rsMain.Rows(0).Item("TrnDate").Value)
-            ClgType = IIf(IsDBNull(rsMain.Rows(0).Item("ClgType").Value), 0, rsMain.Rows(0).Item("ClgType").Value)
-            Amount = IIf(IsDBNull(rsMain.Rows(0).Item("Amount").Value), 0, rsMain.Rows(0).Item("Amount").Value)
-            ChequeDate = IIf(IsDBNull(rsMain.Rows(0).Item("ChequeDate").Value), System.DBNull.Value, rsMain.Rows(0).Item("ChequeDate").Value)
-            ChequeNumber = IIf(IsDBNull(rsMain.Rows(0).Item("ChequeNumber").Value), 0, rsMain.Rows(0).Item("ChequeNumber").Value)
-            ClgBankCode = IIf(IsDBNull(rsMain.Rows(0).Item("ClgBankCode").Value), 0, rsMain.Rows(0).Item("ClgBankCode").Value)
-            ClgBranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("ClgBranchCode").Value), 0, rsMain.Rows(0).Item("ClgBranchCode").Value)
-            drawername = IIf(IsDBNull(rsMain.Rows(0).Item("DrawerName").Value), "", rsMain.Rows(0).Item("DrawerName").Value)
-            EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode").Value), 0, rsMain.Rows(0).Item("EntryNode").Value)
-            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator").Value), 0, rsMain.Rows(0).Item("Operator").Value)
-            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor").Value), 0, rsMain.Rows(0).Item("Supervisor").Value)
-            Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised").Value), 0, rsMain.Rows(0).Item("Authorised").Value)
-            AuthorisationNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthorisationNode").Value), 0, rsMain.Rows(0).Item("AuthorisationNode").Value)
-            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status").Value), 0, rsMain.Rows(0).Item("Status").Value)
-            InValid = IIf(IsDBNull(rsMain.Rows(0).Item("InValid").Value), 0, rsMain.Rows(0).Item("InValid").Value)
-            ReturnReason = IIf(IsDBNull(rsMain.Rows(0).Item("ReturnReason").Value), 0, rsMain.Rows(0).Item("ReturnReason").Value)
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("BranchCode")), 0, rsMain.Rows(0).Item("BranchCode"))
+            BatchID = IIf(IsDBNull(rsMain.Rows(0).Item("BatchId")), 0, rsMain.Rows(0).Item("BatchId"))
+            BatchSrNo = IIf(IsDBNull(rsMain.Rows(0).Item("BatchSrNo")), 0, rsMain.Rows(0).Item("BatchSrNo"))
+            Acno = IIf(IsDBNull(rsMain.Rows(0).Item("Acno")), 0, rsMain.Rows(0).Item("Acno"))
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate")), System.DBNull.Value, rsMain.Rows(0).Item("TrnDate"))
+            ClgType = IIf(IsDBNull(rsMain.Rows(0).Item("ClgType")), 0, rsMain.Rows(0).Item("ClgType"))
+            Amount = IIf(IsDBNull(rsMain.Rows(0).Item("Amount")), 0, rsMain.Rows(0).Item("Amount"))
+            ChequeDate = IIf(IsDBNull(rsMain.Rows(0).Item("ChequeDate")), System.DBNull.Value, rsMain.Rows(0).Item("ChequeDate"))
+            ChequeNumber = IIf(IsDBNull(rsMain.Rows(0).Item("ChequeNumber")), 0, rsMain.Rows(0).Item("ChequeNumber"))
+            ClgBankCode = IIf(IsDBNull(rsMain.Rows(0).Item("ClgBankCode")), 0, rsMain.Rows(0).Item("ClgBankCode"))
+            ClgBranchCode = IIf(IsDBNull(rsMain.Rows(0).Item("ClgBranchCode")), 0, rsMain.Rows(0).Item("ClgBranchCode"))
+            drawername = IIf(IsDBNull(rsMain.Rows(0).Item("DrawerName")), "", rsMain.Rows(0).Item("DrawerName"))
+            EntryNode = IIf(IsDBNull(rsMain.Rows(0).Item("EntryNode")), 0, rsMain.Rows(0).Item("EntryNode"))
+            Operator_Renamed = IIf(IsDBNull(rsMain.Rows(0).Item("Operator")), 0, rsMain.Rows(0).Item("Operator"))
+            Supervisor = IIf(IsDBNull(rsMain.Rows(0).Item("Supervisor")), 0, rsMain.Rows(0).Item("Supervisor"))
+            Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
+            AuthorisationNode = IIf(IsDBNull(rsMain.Rows(0).Item("AuthorisationNode")), 0, rsMain.Rows(0).Item("AuthorisationNode"))
+            Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
+            InValid = IIf(IsDBNull(rsMain.Rows(0).Item("InValid")), 0, rsMain.Rows(0).Item("InValid"))
+            ReturnReason = IIf(IsDBNull(rsMain.Rows(0).Item("ReturnReason")), 0, rsMain.Rows(0).Item("ReturnReason"))
             ' The currency fields are set through their backing fields rather than the properties.
             ' The stored values are the same.
-            mvarCurrencyCode = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyCode").Value), "", rsMain.Rows(0).Item("CurrencyCode").Value)
-            mvarCurrencyRate = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyRate").Value), 0, rsMain.Rows(0).Item("CurrencyRate").Value)
-            mvarCurrencyAmount = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyAmount").Value), 0, rsMain.Rows(0).Item("CurrencyAmount").Value)
+            mvarCurrencyCode = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyCode")), "", rsMain.Rows(0).Item("CurrencyCode"))
+            mvarCurrencyRate = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyRate")), 0, rsMain.Rows(0).Item("CurrencyRate"))
+            mvarCurrencyAmount = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyAmount")), 0, rsMain.Rows(0).Item("CurrencyAmount"))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
@@ -339,30 +339,30 @@ Public Class bTrnClearingAscii
             ' Zero and empty values are stored as DBNull, and FillProperties maps DBNull back to 0
             ' or "", so they round-trip. Amount, Authorised, Status, InValid and the currency rate
             ' and amount are written as they are, so a zero stays 0 in the row.
-            dr.Item("BranchCode").Value = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
-            dr.Item("BatchId").Value = IIf(BatchID = 0, System.DBNull.Value, BatchID)
-            dr.Item("Acno").Value = IIf(Acno = 0, System.DBNull.Value, Acno)
+            dr.Item("BranchCode") = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
+            dr.Item("BatchId") = IIf(BatchID = 0, System.DBNull.Value, BatchID)
+            dr.Item("Acno") = IIf(Acno = 0, System.DBNull.Value, Acno)
             ' Only Nothing becomes DBNull. A DBNull read by FillProperties is written back
             ' unchanged.
-            dr.Item("TrnDate").Value = IIf(IsNothing(TrnDate), System.DBNull.Value, TrnDate)
-            dr.Item("ClgType").Value = IIf(ClgType = 0, System.DBNull.Value, ClgType)
-            dr.Item("Amount").Value = Amount
-            dr.Item("ChequeDate").Value = IIf(IsNothing(ChequeDate), System.DBNull.Value, ChequeDate)
-            dr.Item("ChequeNumber").Value = IIf(ChequeNumber = 0, System.DBNull.Value, ChequeNumber)
-            dr.Item("ClgBankCode").Value = IIf(ClgBankCode = 0, System.DBNull.Value, ClgBankCode)
-            dr.Item("ClgBranchCode").Value = IIf(ClgBranchCode = 0, System.DBNull.Value, ClgBranchCode)
-            dr.Item("DrawerName").Value = IIf(drawername = "", System.DBNull.Value, drawername)
-            dr.Item("EntryNode").Value = IIf(EntryNode = 0, System.DBNull.Value, EntryNode)
-            dr.Item("Operator").Value = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
-            dr.Item("Supervisor").Value = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
-            dr.Item("Authorised").Value = Authorised
-            dr.Item("AuthorisationNode").Value = IIf(AuthorisationNode = 0, System.DBNull.Value, AuthorisationNode)
-            dr.Item("Status").Value = Status
-            dr.Item("InValid").Value = InValid
-            dr.Item("ReturnReason").Value = IIf(ReturnReason = 0, System.DBNull.Value, ReturnReason)
-            dr.Item("CurrencyCode").Value = IIf(mvarCurrencyCode = "", System.DBNull.Value, mvarCurrencyCode)
-            dr.Item("CurrencyRate").Value = mvarCurrencyRate
-            dr.Item("CurrencyAmount").Value = mvarCurrencyAmount
+            dr.Item("TrnDate") = IIf(IsNothing(TrnDate), System.DBNull.Value, TrnDate)
+            dr.Item("ClgType") = IIf(ClgType = 0, System.DBNull.Value, ClgType)
+            dr.Item("Amount") = Amount
+            dr.Item("ChequeDate") = IIf(IsNothing(ChequeDate), System.DBNull.Value, ChequeDate)
+            dr.Item("ChequeNumber") = IIf(ChequeNumber = 0, System.DBNull.Value, ChequeNumber)
+            dr.Item("ClgBankCode") = IIf(ClgBankCode = 0, System.DBNull.Value, ClgBankCode)
+            dr.Item("ClgBranchCode") = IIf(ClgBranchCode = 0, System.DBNull.Value, ClgBranchCode)
+            dr.Item("DrawerName") = IIf(drawername = "", System.DBNull.Value, drawername)
+            dr.Item("EntryNode") = IIf(EntryNode = 0, System.DBNull.Value, EntryNode)
+            dr.Item("Operator") = IIf(Operator_Renamed = 0, System.DBNull.Value, Operator_Renamed)
+            dr.Item("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
+            dr.Item("Authorised") = Authorised
+            dr.Item("AuthorisationNode") = IIf(AuthorisationNode = 0, System.DBNull.Value, AuthorisationNode)
+            dr.Item("Status") = Status
+            dr.Item("InValid") = InValid
+            dr.Item("ReturnReason") = IIf(ReturnReason = 0, System.DBNull.Value, ReturnReason)
+            dr.Item("CurrencyCode") = IIf(mvarCurrencyCode = "", System.DBNull.Value, mvarCurrencyCode)
+            dr.Item("CurrencyRate") = mvarCurrencyRate
+            dr.Item("CurrencyAmount") = mvarCurrencyAmount
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
@@ -496,31 +496,31 @@ Public Class bTrnClearingAscii
                 ' branch, so rejected rows are marked authorised too. A value that is neither pass
                 ' nor reject saves only this stamp.
                 For Each dr In rsValidList.Rows
-                    dr("Supervisor").Value = lgSpr
-                    dr("Authorised").Value = 1
-                    dr("AuthorisationNode").Value = lgAuthoNode
+                    dr("Supervisor") = lgSpr
+                    dr("Authorised") = 1
+                    dr("AuthorisationNode") = lgAuthoNode
                     If intPassRej = TransactionPassRejectEnum.Reject Then
-                        dr("Status").Value = 9
+                        dr("Status") = 9
                     ElseIf intPassRej = TransactionPassRejectEnum.Pass Then
                         ' Take it Directly Transaction
                         With MyClgTrn
-                            .BranchCode = dr("BranchCode").Value
-                            .Acno = dr("Acno").Value
-                            .ClgType = dr("ClgType").Value
-                            .TrnDate = dr("TrnDate").Value
-                            .ClgBranch = dr("ClgBranchCode").Value
+                            .BranchCode = dr("BranchCode")
+                            .Acno = dr("Acno")
+                            .ClgType = dr("ClgType")
+                            .TrnDate = dr("TrnDate")
+                            .ClgBranch = dr("ClgBranchCode")
                             ' Only the clearing bank code is defaulted when null. The other
                             ' columns are passed through as they are.
-                            .BankCode = IIf(IsDBNull(dr("ClgBankCode").Value), 0, dr("ClgBankCode").Value)
-                            .ChequeDate = dr("ChequeDate").Value
-                            .ChequeNumber = dr("ChequeNumber").Value
-                            .Amount = dr("Amount").Value
+                            .BankCode = IIf(IsDBNull(dr("ClgBankCode")), 0, dr("ClgBankCode"))
+                            .ChequeDate = dr("ChequeDate")
+                            .ChequeNumber = dr("ChequeNumber")
+                            .Amount = dr("Amount")
                             .TrnType = TransactionTypeEnum.TransferDebit
                             .CrDr = TransactionNatureEnum.Debit
                             .VoucherType = VoucherTypesEnum.BuyDrafts
                             .VoucherTakenFrom = ModuleTypesEnum.Clearing_Input
-                            .OperatorID = dr("Operator").Value
-                            .EntryNode = dr("EntryNode").Value
+                            .OperatorID = dr("Operator")
+                            .EntryNode = dr("EntryNode")
                             .Supervisor = lgSpr
                             .AuthorisationNode = lgAuthoNode
                             .AuthorisationTime = Now
@@ -541,8 +541,8 @@ Public Class bTrnClearingAscii
                             Else
                                 ' A row that fails validation at pass time is not booked. It is
                                 ' saved with status 9 and InValid = 1 beside the rejected rows.
-                                dr.Item("Status").Value = 9
-                                dr.Item("InValid").Value = 1
+                                dr.Item("Status") = 9
+                                dr.Item("InValid") = 1
                             End If
                             ' One transaction object is reused for every row, so its transaction
                             ' number is cleared before the next row is booked.

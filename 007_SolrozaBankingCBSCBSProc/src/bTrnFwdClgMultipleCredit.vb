@@ -200,21 +200,21 @@ Public Class bTrnFwdClgMultipleCredit
         Try
             ' IIf returns Object and is converted under Option Strict Off, so a stored value
             ' outside the property's type range, such as above 32767 for a Short, throws here.
-            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto").Value), 0, rsMain.Rows(0)("Auto").Value)
-            TrnDate = IIf(IsDBNull(rsMain.Rows(0)("TrnDate").Value), System.DBNull.Value, rsMain.Rows(0)("TrnDate").Value)
-            BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode").Value), 0, rsMain.Rows(0)("BranchCode").Value)
-            CreditID = IIf(IsDBNull(rsMain.Rows(0)("CreditID").Value), 0, rsMain.Rows(0)("CreditID").Value)
-            Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno").Value), 0, rsMain.Rows(0)("Acno").Value)
-            CreditAcno = IIf(IsDBNull(rsMain.Rows(0)("CreditAcno").Value), 0, rsMain.Rows(0)("CreditAcno").Value)
-            Amount = IIf(IsDBNull(rsMain.Rows(0)("Amount").Value), 0, rsMain.Rows(0)("Amount").Value)
-            CreditVoucherNature = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherNature").Value), 0, rsMain.Rows(0)("CreditVoucherNature").Value)
-            CreditVoucherRefer = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherRefer").Value), "", rsMain.Rows(0)("CreditVoucherRefer").Value)
-            CreditSingleSlip = IIf(IsDBNull(rsMain.Rows(0)("CreditSingleSlip").Value), 0, rsMain.Rows(0)("CreditSingleSlip").Value)
-            CreditDate = IIf(IsDBNull(rsMain.Rows(0)("CreditDate").Value), System.DBNull.Value, rsMain.Rows(0)("CreditDate").Value)
-            Particulars = IIf(IsDBNull(rsMain.Rows(0)("Particulars").Value), "", rsMain.Rows(0)("Particulars").Value)
-            MergeStatus = IIf(IsDBNull(rsMain.Rows(0)("MergeStatus").Value), 0, rsMain.Rows(0)("MergeStatus").Value)
-            ValueAuto = IIf(IsDBNull(rsMain.Rows(0)("ValueAuto").Value), 0, rsMain.Rows(0)("ValueAuto").Value)
-            ValueDate = IIf(IsDBNull(rsMain.Rows(0)("ValueDate").Value), System.DBNull.Value, rsMain.Rows(0)("ValueDate").Value)
+            Auto_Renamed = IIf(IsDBNull(rsMain.Rows(0)("Auto")), 0, rsMain.Rows(0)("Auto"))
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0)("TrnDate")), System.DBNull.Value, rsMain.Rows(0)("TrnDate"))
+            BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode")), 0, rsMain.Rows(0)("BranchCode"))
+            CreditID = IIf(IsDBNull(rsMain.Rows(0)("CreditID")), 0, rsMain.Rows(0)("CreditID"))
+            Acno = IIf(IsDBNull(rsMain.Rows(0)("Acno")), 0, rsMain.Rows(0)("Acno"))
+            CreditAcno = IIf(IsDBNull(rsMain.Rows(0)("CreditAcno")), 0, rsMain.Rows(0)("CreditAcno"))
+            Amount = IIf(IsDBNull(rsMain.Rows(0)("Amount")), 0, rsMain.Rows(0)("Amount"))
+            CreditVoucherNature = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherNature")), 0, rsMain.Rows(0)("CreditVoucherNature"))
+            CreditVoucherRefer = IIf(IsDBNull(rsMain.Rows(0)("CreditVoucherRefer")), "", rsMain.Rows(0)("CreditVoucherRefer"))
+            CreditSingleSlip = IIf(IsDBNull(rsMain.Rows(0)("CreditSingleSlip")), 0, rsMain.Rows(0)("CreditSingleSlip"))
+            CreditDate = IIf(IsDBNull(rsMain.Rows(0)("CreditDate")), System.DBNull.Value, rsMain.Rows(0)("CreditDate"))
+            Particulars = IIf(IsDBNull(rsMain.Rows(0)("Particulars")), "", rsMain.Rows(0)("Particulars"))
+            MergeStatus = IIf(IsDBNull(rsMain.Rows(0)("MergeStatus")), 0, rsMain.Rows(0)("MergeStatus"))
+            ValueAuto = IIf(IsDBNull(rsMain.Rows(0)("ValueAuto")), 0, rsMain.Rows(0)("ValueAuto"))
+            ValueDate = IIf(IsDBNull(rsMain.Rows(0)("ValueDate")), System.DBNull.Value, rsMain.Rows(0)("ValueDate"))
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillProperties", g_modName)
         End Try
@@ -227,21 +227,21 @@ Public Class bTrnFwdClgMultipleCredit
 
             ' A zero or empty value is stored as DBNull, and FillProperties turns DBNull back into
             ' zero or "", so zero cannot be saved as a real value.
-            dr("Auto").Value = IIf(Auto_Renamed = 0, System.DBNull.Value, Auto_Renamed)
+            dr("Auto") = IIf(Auto_Renamed = 0, System.DBNull.Value, Auto_Renamed)
             ' Dates go through as they are, so a DBNull held in the property stores a null.
-            dr("TrnDate").Value = TrnDate
-            dr("BranchCode").Value = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
-            dr("Acno").Value = IIf(Acno = 0, System.DBNull.Value, Acno)
-            dr("CreditAcno").Value = IIf(CreditAcno = 0, System.DBNull.Value, CreditAcno)
-            dr("Amount").Value = IIf(Amount = 0, System.DBNull.Value, Amount)
-            dr("CreditVoucherNature").Value = IIf(CreditVoucherNature = 0, System.DBNull.Value, CreditVoucherNature)
-            dr("CreditVoucherRefer").Value = IIf(CreditVoucherRefer = "", System.DBNull.Value, CreditVoucherRefer)
-            dr("CreditSingleSlip").Value = IIf(CreditSingleSlip = 0, System.DBNull.Value, CreditSingleSlip)
-            dr("CreditDate").Value = CreditDate
-            dr("Particulars").Value = IIf(Particulars = "", System.DBNull.Value, Particulars)
-            dr("MergeStatus").Value = IIf(MergeStatus = 0, System.DBNull.Value, MergeStatus)
-            dr("ValueAuto").Value = IIf(ValueAuto = 0, System.DBNull.Value, ValueAuto)
-            dr("ValueDate").Value = ValueDate
+            dr("TrnDate") = TrnDate
+            dr("BranchCode") = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
+            dr("Acno") = IIf(Acno = 0, System.DBNull.Value, Acno)
+            dr("CreditAcno") = IIf(CreditAcno = 0, System.DBNull.Value, CreditAcno)
+            dr("Amount") = IIf(Amount = 0, System.DBNull.Value, Amount)
+            dr("CreditVoucherNature") = IIf(CreditVoucherNature = 0, System.DBNull.Value, CreditVoucherNature)
+            dr("CreditVoucherRefer") = IIf(CreditVoucherRefer = "", System.DBNull.Value, CreditVoucherRefer)
+            dr("CreditSingleSlip") = IIf(CreditSingleSlip = 0, System.DBNull.Value, CreditSingleSlip)
+            dr("CreditDate") = CreditDate
+            dr("Particulars") = IIf(Particulars = "", System.DBNull.Value, Particulars)
+            dr("MergeStatus") = IIf(MergeStatus = 0, System.DBNull.Value, MergeStatus)
+            dr("ValueAuto") = IIf(ValueAuto = 0, System.DBNull.Value, ValueAuto)
+            dr("ValueDate") = ValueDate
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", g_modName)
         End Try
