@@ -477,6 +477,7 @@ CREATE TABLE TrnForwardClgMultipleCredit (
   CreditSingleSlip smallint,
   CreditDate datetime,
   Particulars varchar(255),
+  MergeStatus smallint,
   ValueAuto int,
   ValueDate datetime,
   PRIMARY KEY (Auto, TrnDate, BranchCode, CreditID)

@@ -40,6 +40,7 @@ Public Class dTrnForwardClgMultipleCredit
                     dr("CreditID") = NextNumberInSave(assignedIds, ClgAuto & "|" & BranchId & "|" & CDate(TrnDate).ToString("yyyyMMdd"), Function() GetNextCreditSrNo(ClgAuto, BranchId, CDate(TrnDate)))
                 End If
             Next
+            InsertUpdateRecord = UpdateDataTable(rs, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try

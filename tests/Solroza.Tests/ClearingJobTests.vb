@@ -305,6 +305,24 @@ Public Class ClearingJobTests
         Assert.Equal(800D, CDec(db.GetRecord(1001, batch, 2).Rows(0)("Amount")))
     End Sub
 
+    <Fact>
+    Public Sub AForwardClearingChequesCreditsAreSavedAndReadBack()
+        Client.Run(AddressOf ForwardCreditScenario)
+    End Sub
+
+    ' Two credits of one forward-clearing cheque, each saved as bForwardBooking saves them, are
+    ' numbered 1 and 2 and read back.
+    Private Shared Sub ForwardCreditScenario()
+        For Each amt As Decimal In {300D, 400D}
+            Dim credit As New bTrnFwdClgMultipleCredit With {.Auto_Renamed = 9101, .TrnDate = WorkingDate, .BranchCode = 1001,
+                .Acno = 1001010000001L, .CreditAcno = 1001010000002L, .Amount = amt, .CreditDate = WorkingDate, .ValueDate = WorkingDate}
+            Assert.True(credit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim read As New bTrnFwdClgMultipleCredit
+        Assert.True(read.GetRecord(9101, WorkingDate, 1001, 2S))
+        Assert.Equal(400D, read.Amount)
+    End Sub
+
     ' An authorised customer with a passed SB account (type 10).
     Friend Shared Function OpenSb(ByVal name As String, ByVal checker As Integer) As Double
         Dim no As Integer = NewCustomer(1001, name)
