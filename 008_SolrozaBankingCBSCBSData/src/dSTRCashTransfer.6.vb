@@ -74,7 +74,7 @@ Partial Public Class dSTRCashTransfer
                      & "left(isnull('BRC','') + space(3),3) +   " _
                      & "Right('00' + rtrim(ltrim(convert(char(2),'" & mFMonth & "'))),2) +  " _
                      & "Right('0000' + rtrim(ltrim(convert(char(4),'" & mFYear & "'))),4) +  " _
-                     & "left(isnull(STR('000001', 6),'') + space(6),6) +   " _
+                     & "left(isnull('000001','') + space(6),6) +   " _
                      & "'R' + left(isnull(b.BSRCode,'') + space(20),20) +    " _
                      & "left(isnull(b.Name,'') + space(80),80) +   " _
                      & "left(isnull(b.address1,'')  + space(1) +   " _
@@ -332,7 +332,7 @@ Partial Public Class dSTRCashTransfer
                   & "left(isnull('RAC','') + space(3),3) +   " _
                   & "Right('00' + rtrim(ltrim(convert(char(2),'" & mFMonth & "'))),2) +  " _
                   & "Right('0000' + rtrim(ltrim(convert(char(4),'" & mFYear & "'))),4) +  " _
-                  & "left(isnull(STR('000001', 6),'') + space(6),6) +   " _
+                  & "left(isnull('000001','') + space(6),6) +   " _
                   & "left(isnull(b.BSRCode,'') + space(20),20) +    " _
                   & "right(space(20) + rtrim(ltrim(convert(char(20),a.Acno))),20) +  " _
                   & "isnull(case  " _
