@@ -101,7 +101,7 @@ Partial Public Class dSTRCashTransfer
                   "  select left(isnull('INP','') + space(3),3) +" & _
                    "     Right('00' + rtrim(ltrim(convert(char(2),'" & tMonth & "'))),2) +" & _
                    "    Right('0000' + rtrim(ltrim(convert(char(4),'" & tYear & "'))),4) +" & _
-                   "    left (isnull(STR('000001', 6),'') + space(6),6)  +" & _
+                   "    left (isnull('000001','') + space(6),6)  +" & _
                     "      left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) +" & _
                      "     Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +" & _
                      "    left (isnull(C.Name,'') + space(80),80)  +" & _
@@ -162,7 +162,7 @@ Partial Public Class dSTRCashTransfer
                 Str = Str & "  select Distinct left(isnull('INP','') + space(3),3) +" & _
                            "     Right('00' + rtrim(ltrim(convert(char(2),'" & tMonth & "'))),2) +" & _
                            "    Right('0000' + rtrim(ltrim(convert(char(4),'" & tYear & "'))),4) +" & _
-                           "    left (isnull(STR('000001', 6),'') + space(6),6)  +" & _
+                           "    left (isnull('000001','') + space(6),6)  +" & _
                            "      left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) +" & _
                            "     Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +" & _
                            "    left (isnull(j.Name,'') + space(80),80)  +" & _
@@ -223,7 +223,7 @@ Partial Public Class dSTRCashTransfer
                 Str = Str & "  select Distinct left(isnull('INP','') + space(3),3) +" & _
 "     Right('00' + rtrim(ltrim(convert(char(2),'" & tMonth & "'))),2) +" & _
 "    Right('0000' + rtrim(ltrim(convert(char(4),'" & tYear & "'))),4) +" & _
-"    left (isnull(STR('000001', 6),'') + space(6),6)  +" & _
+"    left (isnull('000001','') + space(6),6)  +" & _
 "      left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) +" & _
 "     Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +" & _
 "    left (isnull(j.Name,'') + space(80),80)  +" & _
@@ -276,7 +276,7 @@ Partial Public Class dSTRCashTransfer
      "select Distinct left(isnull('INP','') + space(3),3) +" & _
      "     Right('00' + rtrim(ltrim(convert(char(2),'" & tMonth & "'))),2) +" & _
      "    Right('0000' + rtrim(ltrim(convert(char(4),'" & tYear & "'))),4) +" & _
-     "    left (isnull(STR('000001', 6),'') + space(6),6)  +" & _
+     "    left (isnull('000001','') + space(6),6)  +" & _
      "      left((select isnull(BsrCode,'') from Branchmaster where code = a.branchcode) + space(20),20) +" & _
      "     Right(space(20) + rtrim(ltrim(convert(char(20),a.acno))),20) +" & _
      "    left (isnull(J.Name,'') + space(80),80)  +" & _
