@@ -231,7 +231,7 @@ Partial Public Class dCashTransfer : Inherits clsCommon
                       "from ( " & _
                       "select x.acno, " & _
                       "  left(isnull('TRN','') + space(3),3) + " & _
-                      "  left(isnull(STR('000001', 6),'') + space(6),6) + " & _
+                      "  left(isnull('000001','') + space(6),6) + " & _
                       "  left((select isnull(BsrCode,'') from Branchmaster where code = x.branchcode) + space(20),20) + " & _
                       "  Right(space(20) + rtrim(ltrim(convert(char(20),x.Acno))),20) + " & _
                       "     Right('0000' + rtrim(ltrim(  isnull(convert(char(4),year(x.trnDate)),'')     )),4) + '-' + " & _
