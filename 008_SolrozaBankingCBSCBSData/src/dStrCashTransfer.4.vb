@@ -120,7 +120,7 @@ Partial Public Class dSTRCashTransfer
                     "left(isnull('LPE','') + space(3),3)    " & _
                     "+  Right('00' + rtrim(ltrim(convert(char(2),'" & pMon & "'))),2) " & _
                     "+  Right('0000' + rtrim(ltrim(convert(char(4),'" & pYr & "'))),4) " & _
-                    "+  left(isnull(STR('000001', 6),'') + space(6),6)  " & _
+                    "+  left(isnull('000001','') + space(6),6)  " & _
                     "+     left (isnull(b.BsrCode,'') + space(7),7) " & _
                     "+    Right('00000000000000000000' + rtrim(ltrim(convert(char(20),a.acno))),20) " & _
                     "+  left(isnull('A','') + space(1),1) " & _
