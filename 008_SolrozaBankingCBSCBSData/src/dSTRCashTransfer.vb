@@ -226,7 +226,7 @@ Public Partial Class dSTRCashTransfer
                     qry = " select IDENTITY(int, 1,1) AS Auto, ab.Acno, ab.Col1, ab.trndate Into " & TempTable & " from (" _
                     & " select x.acno," _
                     & "   left(isnull('TRN','') + space(3),3) +" _
-                    & "   left(isnull(STR('000001', 6),'') + space(6),6) +" _
+                    & "   left(isnull('000001','') + space(6),6) +" _
                     & "   left((select isnull(BsrCode,'') from Branchmaster where code = x.branchcode) + space(7),7) +" _
                     & "   Right('00000000000000000000' + rtrim(ltrim(convert(char(20),x.Acno))),20) +" _
                     & "      Right('00000000000000000000' + rtrim(ltrim(convert(char(20),x.Auto))),20) +" _
