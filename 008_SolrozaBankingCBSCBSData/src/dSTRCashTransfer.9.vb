@@ -99,8 +99,8 @@ Partial Public Class dSTRCashTransfer
                 Q = "select Distinct IDENTITY(int, 1,1) AS Auto, " &
                 " " &
                 " left(isnull('RPT','') + space(3),3) + " & _
-                "   Right('00' + rtrim(ltrim(convert(char(2),'03'))),2) + " & _
-                "   Right('0000' + rtrim(ltrim(convert(char(4),'2013'))),4) + " & _
+                "   Right('00' + rtrim(ltrim(convert(char(2),'" & mMonth & "'))),2) + " & _
+                "   Right('0000' + rtrim(ltrim(convert(char(4),'" & mYear & "'))),4) + " & _
                 "   left(isnull('000001','') + space(6),6) +  " & _
                 "   right(space(20) + rtrim(ltrim(convert(char(20),a.Acno))),20) + " & _
                 "   left(isnull(a.Name,'') + space(80),80) +  " & _
