@@ -49,6 +49,12 @@ Partial Public Class DataCommon
 FuncExit:
             Return True
 Nextstep:
+            If DBType = DataBaseTypeEnum.SQLSERVER And TableName.StartsWith("#") Then
+                ' A # table lives in tempdb, out of this database's sysobjects, and only on this
+                ' session's connection, so it is looked up and dropped in one statement.
+                ExecuteQuery("if object_id('tempdb.." & Replace(TableName, "'", "''") & "') is not null drop table " & TableName, pCloseConn, 180)
+                Return True
+            End If
             Dim dt As New DataTable
 
             If DBType = DataBaseTypeEnum.Oracle Then

@@ -323,7 +323,7 @@ Partial Public Class dTrialBalance
                         ' Past-date rates are copied into #TPLCCY123 and are used only when that
                         ' insert reports rows. Otherwise the current currency table supplies both
                         ' passes.
-                        ExecuteQuery("if object_id('tempdb..#TPLCCY123') is not null drop table #TPLCCY123", False, 180)
+                        DropTableExist("#TPLCCY123", False)
                         strSql = "select code,isnull(notrate,0) as notrate into #TPLCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         If ExecuteQuery(strSql, False, 180) > 0 Then
                             strTable = "#TPLCCY123"

@@ -293,7 +293,7 @@ Partial Public Class dTrialBalance
                     ' The dated copy is used only if it returned rows. With no history for that
                     ' date, the current currency table is used instead.
                     If IsDBNull(vTmpDate) OrElse pDate <> CDate(vTmpDate) Then
-                        ExecuteQuery("if object_id('tempdb..#TPLCCY123') is not null drop table #TPLCCY123", False, 180)
+                        DropTableExist("#TPLCCY123", False)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TPLCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         If ExecuteQuery(strQuery, False, 180) > 0 Then vCCY = "#TPLCCY123"
                     End If

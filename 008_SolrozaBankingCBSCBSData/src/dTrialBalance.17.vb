@@ -404,8 +404,7 @@ Partial Public Class dTrialBalance
                         ' History rates for pDate are copied first and used only if at least one
                         ' row came back. Otherwise the current currency table is used, so a day
                         ' with no history rows still gets restated.
-                        ' A # table lives in tempdb, where DropTableExist's sysobjects look-up does not see it.
-                        ExecuteQuery("if object_id('tempdb..#TPLCCY123') is not null drop table #TPLCCY123", False, 180)
+                        DropTableExist("#TPLCCY123", False)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TPLCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         If ExecuteQuery(strQuery, False, 180) > 0 Then
                             strCurrTbl = "#TPLCCY123"

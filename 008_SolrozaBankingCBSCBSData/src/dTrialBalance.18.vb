@@ -393,7 +393,7 @@ Partial Public Class dTrialBalance
                         ' Rates for a past date are copied into #TCCY123. The copy replaces the
                         ' current currency table only when it reports rows; otherwise today's
                         ' rates are used.
-                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
+                        DropTableExist("#TCCY123", False)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"
@@ -442,7 +442,7 @@ Partial Public Class dTrialBalance
                     intResult = 0
                     strAppcTable = "currency"
                     If IsDBNull(wrkdate) OrElse pDate <> CDate(wrkdate) Then
-                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
+                        DropTableExist("#TCCY123", False)
                         strQuery = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         intResult = ExecuteQuery(strQuery, False, 180)
                         If intResult > 0 Then strAppcTable = "#TCCY123"

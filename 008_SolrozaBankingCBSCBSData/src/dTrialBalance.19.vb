@@ -496,7 +496,7 @@ Partial Public Class dTrialBalance
                     If pDate <> CDate(vrWorkingDate) Then
                         ' Copies that day's history rates into a session temporary table so the
                         ' joins below read one consistent set.
-                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
+                        DropTableExist("#TCCY123", False)
                         strSQL = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngTemp = ExecuteQuery(strSQL, False, 180)
                         ' When ExecuteQuery returns zero for the copy, the current rates in

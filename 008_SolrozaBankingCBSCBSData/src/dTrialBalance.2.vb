@@ -353,7 +353,7 @@ Partial Public Class dTrialBalance
                         ' when at least one row was copied. Otherwise the current currency table
                         ' is used. Unlike on SQL Server, Oracle does not fall back to the current
                         ' table.
-                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
+                        DropTableExist("#TCCY123", False)
                         strSQLCom = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngGLRows = ExecuteQuery(strSQLCom, False, 180)
                         If lngGLRows > 0 Then
@@ -403,7 +403,7 @@ Partial Public Class dTrialBalance
                     strAsOnDateTable = "currency"
                     lngGLRows = 0
                     If IsDBNull(dtWorkingDate) OrElse pDate <> CDate(dtWorkingDate) Then
-                        ExecuteQuery("if object_id('tempdb..#TCCY123') is not null drop table #TCCY123", False, 180)
+                        DropTableExist("#TCCY123", False)
                         strSQLCom = "select code,isnull(notrate,0) as notrate into #TCCY123 from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         lngGLRows = ExecuteQuery(strSQLCom, False, 180)
                         If lngGLRows > 0 Then
