@@ -197,11 +197,9 @@ Partial Public Class bChargeCalcARS
                         tGLDesc = "Turnover Charges Dr. To A/c " & pAcNo
                     End If
 
-                    ' The result of the income leg is not checked; True is returned once the
-                    ' customer leg is saved.
-                    sSaveDailyTrn(pCharges, 3, tGLDesc, pPLAcNo, 15, pOfficeHead, pExpenditure, mSNo, mYear, 0, "", 0)
-
-                    ApplyChargesForTurnover = True
+                    ' The result of the income leg is returned, so True means both legs were
+                    ' saved.
+                    ApplyChargesForTurnover = sSaveDailyTrn(pCharges, 3, tGLDesc, pPLAcNo, 15, pOfficeHead, pExpenditure, mSNo, mYear, 0, "", 0)
 
                 Else
                     ApplyChargesForTurnover = False
@@ -406,17 +404,21 @@ Partial Public Class bChargeCalcARS
                 ' The row that is filled is the last row of rsFinalOutPut.
                 pBlock = rsFinalOutPut.Rows.Count - 1
                 With rsFinalOutPut
-                    ' The slab columns are copied from the first slab row, not from the matched
-                    ' slab. CalculatedCharges subtracts that row's Fixed value.
-                    .Rows(pBlock)("EffFrom") = pRsSlab.Rows(0)("EffFrom")
-                    .Rows(pBlock)("EffTo") = pRsSlab.Rows(0)("EffTo")
-                    .Rows(pBlock)("SlabFrom") = pRsSlab.Rows(0)("SlabFrom")
-                    .Rows(pBlock)("SlabTo") = pRsSlab.Rows(0)("SlabTo")
-                    .Rows(pBlock)("FlatCharge") = pRsSlab.Rows(0)("Flat")
-                    .Rows(pBlock)("Fixed") = pRsSlab.Rows(0)("Fixed")
-                    .Rows(pBlock)("CalculatedCharges") = FChGForAmountBalance - pRsSlab.Rows(0)("Fixed")
-                    .Rows(pBlock)("MinCharges") = pRsSlab.Rows(0)("Minimum")
-                    .Rows(pBlock)("MaxCharges") = pRsSlab.Rows(0)("Maximum")
+                    ' The slab columns are copied from the matched slab. CalculatedCharges
+                    ' subtracts that row's Fixed value.
+                    If pSlabNo <> -1 Then
+                        .Rows(pBlock)("EffFrom") = pRsSlab.Rows(pSlabNo - 1)("EffFrom")
+                        .Rows(pBlock)("EffTo") = pRsSlab.Rows(pSlabNo - 1)("EffTo")
+                        .Rows(pBlock)("SlabFrom") = pRsSlab.Rows(pSlabNo - 1)("SlabFrom")
+                        .Rows(pBlock)("SlabTo") = pRsSlab.Rows(pSlabNo - 1)("SlabTo")
+                        .Rows(pBlock)("FlatCharge") = pRsSlab.Rows(pSlabNo - 1)("Flat")
+                        .Rows(pBlock)("Fixed") = pRsSlab.Rows(pSlabNo - 1)("Fixed")
+                        .Rows(pBlock)("CalculatedCharges") = FChGForAmountBalance - pRsSlab.Rows(pSlabNo - 1)("Fixed")
+                        .Rows(pBlock)("MinCharges") = pRsSlab.Rows(pSlabNo - 1)("Minimum")
+                        .Rows(pBlock)("MaxCharges") = pRsSlab.Rows(pSlabNo - 1)("Maximum")
+                    Else
+                        .Rows(pBlock)("CalculatedCharges") = FChGForAmountBalance
+                    End If
                     .Rows(pBlock)("FinalApplChg") = FChGForAmountBalance
                 End With
 
