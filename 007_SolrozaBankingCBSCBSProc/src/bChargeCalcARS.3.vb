@@ -92,7 +92,7 @@ fExitHere:
                     ' A null PatternNo is treated as "0".
                     pPatStr = IIf(IsDBNull(rsPat.Rows(0).Item("PatternNo")), "0", rsPat.Rows(0).Item("PatternNo"))
                     ' A null, blank or "0" sub-pattern falls back to vcDefMstSubPatNo.
-                    If IsDBNull(pSubPatNo) Or ((Trim(pSubPatNo) = "") Or pSubPatNo = "0") Then
+                    If IsDBNull(pSubPatNo) OrElse ((Trim(pSubPatNo) = "") Or pSubPatNo = "0") Then
                         pSubPatNo = vcDefMstSubPatNo
                     Else
                         ' This pads the sub-pattern with leading zeros to three characters, so "7"
