@@ -101,7 +101,7 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 			
 			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				drNew = rsMain.NewRow
-				rsMain.Rows.Add(drNew)
+				rsMain.Rows.InsertAt(drNew, 0)
 			End If
 			Call FillRs()
 			
@@ -120,9 +120,8 @@ Public Class bChargesSubPatternMaster : Inherits BusinessCommon
 		Dim rsTemp As DataTable
 		Try
 			obj = New dChargesSubPatternMaster
-			' The lookup uses the chgSubPatId property, so it fails the same way as CShort on a
-			' blank or out-of-range id.
-			rsTemp = obj.GetRecord(CShort(chgSubPatId), "")
+			' The lookup uses the id passed in by the caller.
+			rsTemp = obj.GetRecord(pGradeId, "")
 			If rsTemp Is Nothing Then
 				IsExisting = False
 				Exit Function
