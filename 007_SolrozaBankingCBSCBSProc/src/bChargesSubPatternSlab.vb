@@ -46,8 +46,7 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
     Private mvarStatus As Byte 'local copy
 
     ''' <summary>
-    ''' Filled only by LetAppliedSlabs; GetAppliedSlabs fills a local array of the same name
-    ''' instead.
+    ''' Filled by LetAppliedSlabs and by GetAppliedSlabs.
     ''' </summary>
     Dim mvarAppliedSlabs(,) As Object
 
@@ -341,6 +340,18 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Writes the authorisation properties into every slab row that GetRecord loaded.
+    ''' </summary>
+    Private Sub FillAuthorisation()
+        For Each dr As DataRow In rsMain.Rows
+            dr("IsAuthorised") = IsAuthorised
+            dr("Supervisor") = Supervisor
+            dr("AuthorisationDate") = AuthorisationDate
+            dr("Status") = Status
+        Next
+    End Sub
+
 #Region "Add/Update Data"
 
     ''' <summary>
@@ -451,8 +462,8 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
 
 #Region "Supervisory Function"
     ''' <summary>
-    ''' Returns True on every path that does not throw, including when no record is found or
-    ''' pntPassReject is neither Passed nor Rejected.
+    ''' Returns True only when the record is found and saved; False when no record is found, the
+    ''' save fails, or pntPassReject is neither Passed nor Rejected.
     ''' </summary>
     Public Function PassReject(ByVal pnSpr As Int32, ByVal pPatternNo As String, ByVal pSubPatternNo As String, ByVal pntPassReject As TransactionPassRejectEnum) As Boolean
         Dim dtUpdateAuthParam As New DataTable
@@ -469,20 +480,22 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
 
                     If pntPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                         .Status = EnumClass.ModuleStatusEnum.Authorised
+                        .FillAuthorisation()
                         ' dtUpdateAuthParam has no rows, so this save adds no rows and passes
-                        ' rsMain as GetRecord loaded it. The properties set above are not copied
-                        ' into rsMain here.
+                        ' rsMain as GetRecord loaded it. FillAuthorisation copies the properties
+                        ' set above into every slab row of rsMain.
                         If .InsertUpdateRecord(DataUpdateEnum.Update, dtUpdateAuthParam) = True Then
                             Return True
                         End If
                     ElseIf pntPassReject = EnumClass.TransactionPassRejectEnum.Reject Then
                         .Status = EnumClass.ModuleStatusEnum.Rejected
+                        .FillAuthorisation()
                         If .InsertUpdateRecord(DataUpdateEnum.Update, dtUpdateAuthParam) = True Then
                             Return True
                         End If
                     End If
                 End If
-                Return True
+                Return False
             End With
 
 
@@ -522,7 +535,6 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
         Dim keyCounter As Object
         Dim varStr2
         Dim fieldCounter As Object
-        Dim mvarAppliedSlabs(,) As Object
         Try
 
             objData = New dChargesSubPatternSlab()
@@ -539,12 +551,12 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
             ' The last element after Split is skipped, so the string is taken to end with a record
             ' delimiter. For example, "a^b|c^d|" splits into three parts and two records are read,
             ' each with room for five fields (0 to 4).
-            ReDim mvarAppliedSlabs(UBound(varStr) - 1, 4)
+            ReDim Me.mvarAppliedSlabs(UBound(varStr) - 1, 4)
 
             For keyCounter = 0 To UBound(varStr) - 1
-                varStr2 = Split(varStr(keyCounter), vcRECORDDELIMITER)
-                For fieldCounter = 0 To UBound(varStr2) - 1
-                    mvarAppliedSlabs(keyCounter, fieldCounter) = varStr2(fieldCounter)
+                varStr2 = Split(varStr(keyCounter), vcFIELDDELIMITER)
+                For fieldCounter = 0 To Math.Min(UBound(varStr2) - 1, 4)
+                    Me.mvarAppliedSlabs(keyCounter, fieldCounter) = varStr2(fieldCounter)
                 Next
             Next
 
@@ -559,7 +571,8 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
 
     ''' <summary>
     ''' Saves the slabs in dtSlabs against the existing rows of the pattern and sub-pattern. Added
-    ''' rows become new rows; all other rows overwrite the row with the same Auto.
+    ''' rows become new rows; deleted rows delete the row with the same Auto; all other rows
+    ''' overwrite the row with the same Auto.
     ''' </summary>
     Public Function InsertUpdateSlabs(ByVal PatternID As String, ByVal SubPatternID As String, ByVal OperatorID As Int32, ByVal dtSlabs As DataTable) As Boolean
         Dim objDPattern As dChargesSubPatternSlab
@@ -596,6 +609,10 @@ Public Class bChargesSubPatternSlab : Inherits BusinessCommon
                     dr("auto") = newAutoNo
                     maxSlabNo = maxSlabNo + 1
                     dr("SlabNo") = maxSlabNo
+                ElseIf Row.RowState = DataRowState.Deleted Then
+                    dr = rsMain.Rows.Find(Row("Auto", DataRowVersion.Original))
+                    If Not IsNothing(dr) Then dr.Delete()
+                    Continue For
                 Else
                     dr = rsMain.Rows.Find(Row("Auto"))
                 End If
