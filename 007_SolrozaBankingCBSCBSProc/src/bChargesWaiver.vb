@@ -203,6 +203,7 @@ Public Class bChargesWaiver
 
         Try
             IsValid = True
+            ErrorStr = ""
 
             If (Acno = 0) Then
                 IsValid = False
