@@ -553,9 +553,10 @@ Public Class bChequeBook
 
                     Else
 
-                        If blnPass = False And blnReject = False Then
-                            Result = db.InsertUpdateRecord(rsMain)
+                        If blnPass = True And blnReject = False Then
+                            rsMain.Rows(0)("Authorised") = 1
                         End If
+                        Result = db.InsertUpdateRecord(rsMain)
                     End If
 
                 End If
@@ -1028,6 +1029,8 @@ Public Class bChequeBook
             ' strReason is overwritten, so a book with both used and stopped pages reports the
             ' stop-payment message. soutReason keeps the reason from the last removed row.
             For Each rsR In rsLisToDeleteChqBk.Rows
+                blnUsed = False
+                blnStopPay = False
                 If Not IsDBNull(rsR("PaidInd")) Then
                     For i = 1 To intPages
                         If Mid(CStr(rsR("PaidInd")), i, 1) = "1" Then
