@@ -389,10 +389,10 @@ Public Class bChequeBookRequest
 
             'Add a new Record to the Recordset in case of Insertmode
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
-                ' The new row is appended after any rows already loaded. FillRs fills Rows(0), so
-                ' the appended row is the one filled only when the table was empty before.
+                ' The new row is put at index 0, ahead of any rows already loaded, so it is the
+                ' row that FillRs fills.
                 NewRow = rsMain.NewRow()
-                rsMain.Rows.Add(NewRow)
+                rsMain.Rows.InsertAt(NewRow, 0)
             End If
 
 
