@@ -253,9 +253,11 @@ Public Class bChequeBookSummary
                 'Create a recordset with just one record
                 rsMain = New DataTable
 
-                'We also need to update the recordset with values existing for the record
-                'in the table
-                lblnRecordExists = GetRecord(0)
+                'We also need the layout of the table, without keeping any of its existing rows
+                'or changing the properties
+                rsMain = lClsChequeBkSummary.GetRecord(0, "")
+                lblnRecordExists = rsMain.Rows.Count > 0
+                rsMain.Clear()
 
                 'Create a new record
                 lrowNew = rsMain.NewRow
