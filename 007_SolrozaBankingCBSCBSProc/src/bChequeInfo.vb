@@ -453,10 +453,11 @@ Public Class bDailyAsciiImpLog
                 rsMain = New DataTable
                 GetRecord(BranchCode, FileName)
                 rowTemp = rsMain.NewRow
+                rsMain.Rows.Add(rowTemp)
             End If
 
-            ' FillRs writes into row 0 of rsMain, so the table must already hold a row from an
-            ' earlier GetRecord.
+            ' FillRs writes into row 0 of rsMain, so the table must already hold a row, either
+            ' added above or from an earlier GetRecord.
             FillRs()
 
             success = dClass.InsertUpdateRecord(rsMain)
