@@ -178,10 +178,14 @@ Public Class bChequesRecdClgHouse
 
                 End If
                 If UpdateMode = EnumClass.DataUpdateEnum.Update Then
-                    ' With ToGenerateGLEntries set, this path only checks that every listed branch
-                    ' has an HO account; no vouchers are posted here.
+                    ' With ToGenerateGLEntries set, this path first checks that every listed branch
+                    ' has an HO account, then posts the vouchers.
                     If BranchWiseDataDispatched = 1 And ToGenerateGLEntries And BranchDataListForGLEntries <> "" Then
                         If checkValidityForGLVchDuringDispatch(mvarCityCode, BranchDataListForGLEntries) = False Then
+                            InsertUpdateRecord = False
+                            Exit Function
+                        End If
+                        If GenerateGLVchsWhenIwClgDispToBranches = False Then
                             InsertUpdateRecord = False
                             Exit Function
                         End If
@@ -535,6 +539,7 @@ Public Class bChequesRecdClgHouse
                 End If
                 If CheckGLAcNo Then
                     With dRef
+                        .TrnAuto = 0
                         .BranchCode = mvarEntryBranchCode
                         .AcNo = HOAccNo
                         .TrnDate = lgEntryDate
