@@ -677,9 +677,10 @@ Public Class bChqDetails
     Private Sub FillRs()
         Try
             With rsMain
-                ' Date fields are written unchanged, so each must hold a Date or DBNull.Value that
-                ' the column accepts.
-                .Rows(0)("TrnDate") = TrnDate
+                ' Date fields are written as they are, except that Nothing is written as
+                ' DBNull.Value, so each must hold a Date, Nothing or DBNull.Value that the column
+                ' accepts.
+                .Rows(0)("TrnDate") = IIf(TrnDate Is Nothing, DBNull.Value, TrnDate)
                 .Rows(0)("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
                 .Rows(0)("LocalOutstation") = IIf(LocalOutstation = 0, DBNull.Value, LocalOutstation)
                 .Rows(0)("OwnOther") = IIf(OwnOther = 0, DBNull.Value, OwnOther)
@@ -687,7 +688,7 @@ Public Class bChqDetails
                 .Rows(0)("AcNoAlpha") = IIf(AcNoAlpha = "", DBNull.Value, AcNoAlpha)
                 .Rows(0)("Name") = IIf(Name = "", DBNull.Value, Name)
                 .Rows(0)("ChqNo") = IIf(ChqNo = 0, DBNull.Value, ChqNo)
-                .Rows(0)("ChqDate") = ChqDate
+                .Rows(0)("ChqDate") = IIf(ChqDate Is Nothing, DBNull.Value, ChqDate)
                 .Rows(0)("Amount") = IIf(Amount = 0, DBNull.Value, Amount)
                 .Rows(0)("BCBCode") = IIf(BCBCode = "", DBNull.Value, BCBCode)
                 .Rows(0)("BankCode") = IIf(BankCode = 0, DBNull.Value, BankCode)
@@ -700,10 +701,10 @@ Public Class bChqDetails
                 .Rows(0)("Charges") = IIf(Charges = 0, DBNull.Value, Charges)
                 .Rows(0)("FrontScanOver") = IIf(FrontScanOver = 0, DBNull.Value, FrontScanOver)
                 .Rows(0)("FrontImgSize") = IIf(FrontImgSize = 0, DBNull.Value, FrontImgSize)
-                .Rows(0)("FrontImgDate") = FrontImgDate
+                .Rows(0)("FrontImgDate") = IIf(FrontImgDate Is Nothing, DBNull.Value, FrontImgDate)
                 .Rows(0)("BackScanOver") = IIf(BackScanOver = 0, DBNull.Value, BackScanOver)
                 .Rows(0)("BackImgSize") = IIf(BackImgSize = 0, DBNull.Value, BackImgSize)
-                .Rows(0)("BackImgDate") = BackImgDate
+                .Rows(0)("BackImgDate") = IIf(BackImgDate Is Nothing, DBNull.Value, BackImgDate)
                 .Rows(0)("UniqueNo") = IIf(UniqueNo = "", DBNull.Value, UniqueNo)
                 .Rows(0)("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
                 .Rows(0)("Opr") = IIf(Opr = 0, DBNull.Value, Opr)
@@ -711,22 +712,22 @@ Public Class bChqDetails
                 .Rows(0)("Status") = IIf(Status = 0, DBNull.Value, Status)
                 .Rows(0)("Exported") = IIf(Exported = 0, DBNull.Value, Exported)
                 .Rows(0)("ExportMedia") = IIf(ExportMedia = 0, DBNull.Value, ExportMedia)
-                .Rows(0)("ExportDate") = ExportDate
+                .Rows(0)("ExportDate") = IIf(ExportDate Is Nothing, DBNull.Value, ExportDate)
                 .Rows(0)("ExportBy") = IIf(ExportBy = "", DBNull.Value, ExportBy)
                 .Rows(0)("BookedInTBA") = IIf(BookedInTBA = 0, DBNull.Value, BookedInTBA)
-                .Rows(0)("BookingDate") = BookingDate
+                .Rows(0)("BookingDate") = IIf(BookingDate Is Nothing, DBNull.Value, BookingDate)
                 .Rows(0)("BookingVchrNo") = IIf(BookingVchrNo = 0, DBNull.Value, BookingVchrNo)
                 .Rows(0)("PostedInTBA") = IIf(PostedInTBA = 0, DBNull.Value, PostedInTBA)
-                .Rows(0)("PostingDate") = PostingDate
+                .Rows(0)("PostingDate") = IIf(PostingDate Is Nothing, DBNull.Value, PostingDate)
                 .Rows(0)("CreditedInTBA") = IIf(CreditedInTBA = 0, DBNull.Value, CreditedInTBA)
-                .Rows(0)("CreditDate") = CreditDate
+                .Rows(0)("CreditDate") = IIf(CreditDate Is Nothing, DBNull.Value, CreditDate)
                 .Rows(0)("Returned") = IIf(Returned = 0, DBNull.Value, Returned)
-                .Rows(0)("ReturnDate") = ReturnDate
+                .Rows(0)("ReturnDate") = IIf(ReturnDate Is Nothing, DBNull.Value, ReturnDate)
                 .Rows(0)("ReturnReason") = IIf(ReturnReason = 0, DBNull.Value, ReturnReason)
                 .Rows(0)("RetChrgPattern") = IIf(RetChrgPattern = 0, DBNull.Value, RetChrgPattern)
                 .Rows(0)("RetCharges") = IIf(RetCharges = 0, DBNull.Value, RetCharges)
                 .Rows(0)("Archived") = IIf(Archived = 0, DBNull.Value, Archived)
-                .Rows(0)("ArchivedOn") = ArchivedOn
+                .Rows(0)("ArchivedOn") = IIf(ArchivedOn Is Nothing, DBNull.Value, ArchivedOn)
                 .Rows(0)("ArchiveLabel") = IIf(ArchiveLabel = "", DBNull.Value, ArchiveLabel)
 
                 .Rows(0)("CopyTemporary") = IIf(CopyTemporary = 0, DBNull.Value, CopyTemporary)
