@@ -221,10 +221,10 @@ Public Class bClearingBanks
                 .Rows(0).Item("CityCode") = CityCode
                 ' A blank clearing-house flag is stored as "0", matching what FillProperties loads
                 ' for NULL.
-                .Rows(0).Item("ClgHouse1") = IIf(IsNothing(mvarClgHouse1) OrElse mvarClgHouse1.ToString.Trim = "", "0", mvarClgHouse1)
-                .Rows(0).Item("ClgHouse2") = IIf(IsNothing(mvarClgHouse2) OrElse mvarClgHouse2.ToString.Trim = "", "0", mvarClgHouse2)
-                .Rows(0).Item("ClgHouse3") = IIf(IsNothing(mvarClgHouse3) OrElse mvarClgHouse3.ToString.Trim = "", "0", mvarClgHouse3)
-                .Rows(0).Item("ClgHouse4") = IIf(IsNothing(mvarClgHouse4) OrElse mvarClgHouse4.ToString.Trim = "", "0", mvarClgHouse4)
+                .Rows(0).Item("ClgHouse1") = IIf(mvarClgHouse1 = ControlChars.NullChar OrElse mvarClgHouse1.ToString.Trim = "", "0", mvarClgHouse1)
+                .Rows(0).Item("ClgHouse2") = IIf(mvarClgHouse2 = ControlChars.NullChar OrElse mvarClgHouse2.ToString.Trim = "", "0", mvarClgHouse2)
+                .Rows(0).Item("ClgHouse3") = IIf(mvarClgHouse3 = ControlChars.NullChar OrElse mvarClgHouse3.ToString.Trim = "", "0", mvarClgHouse3)
+                .Rows(0).Item("ClgHouse4") = IIf(mvarClgHouse4 = ControlChars.NullChar OrElse mvarClgHouse4.ToString.Trim = "", "0", mvarClgHouse4)
                 .Rows(0).Item("Status") = IIf(mvarStatus = 0, DBNull.Value, mvarStatus)
                 .Rows(0).Item("IsSelfBank") = IIf(mvarIsSelfBank = 0, DBNull.Value, mvarIsSelfBank)
             End With
