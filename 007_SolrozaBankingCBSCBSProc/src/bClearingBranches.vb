@@ -353,19 +353,19 @@ Public Class bClearingBranches
 				' writes no history entry.
 				If rsMain.Rows(0)("Name").ToString.Trim <> (Name & "").Trim Then
 					bDataChanged = True
-					myChangeHistory.AddChanges(9999, iBatchID, "GovernmentHead", "Name", rsMain.Rows(0)("Name").ToString.Trim, "Old Name : " & rsMain.Rows(0)("Name").ToString.Trim, (Name & "").Trim, "New Name: " & (Name & "").Trim, Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
+					myChangeHistory.AddChanges(9999, iBatchID, "ClearingBranches", "Name", rsMain.Rows(0)("Name").ToString.Trim, "Old Name : " & rsMain.Rows(0)("Name").ToString.Trim, (Name & "").Trim, "New Name: " & (Name & "").Trim, Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
 				End If
 				If GetShortValue(rsMain.Rows(0)("HighValue")) <> HighValue Then
 					bDataChanged = True
-					myChangeHistory.AddChanges(9999, iBatchID, "GovernmentHead", "HighValue", CStr(GetShortValue(rsMain.Rows(0)("HighValue"))), "Old HighValue : " & CStr(GetShortValue(rsMain.Rows(0)("HighValue"))), CStr(HighValue), "New HighValue: " & CStr(HighValue), Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
+					myChangeHistory.AddChanges(9999, iBatchID, "ClearingBranches", "HighValue", CStr(GetShortValue(rsMain.Rows(0)("HighValue"))), "Old HighValue : " & CStr(GetShortValue(rsMain.Rows(0)("HighValue"))), CStr(HighValue), "New HighValue: " & CStr(HighValue), Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
 				End If
 				If rsMain.Rows(0)("ClearingApplicable").ToString.Trim <> (ClearingApplicable & "").Trim Then
 					bDataChanged = True
-					myChangeHistory.AddChanges(9999, iBatchID, "GovernmentHead", "ClearingApplicable", rsMain.Rows(0)("ClearingApplicable").ToString.Trim, "Old ClearingApplicable : " & rsMain.Rows(0)("ClearingApplicable").ToString.Trim, (ClearingApplicable & "").Trim, "New ClearingApplicable: " & (ClearingApplicable & "").Trim, Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
+					myChangeHistory.AddChanges(9999, iBatchID, "ClearingBranches", "ClearingApplicable", rsMain.Rows(0)("ClearingApplicable").ToString.Trim, "Old ClearingApplicable : " & rsMain.Rows(0)("ClearingApplicable").ToString.Trim, (ClearingApplicable & "").Trim, "New ClearingApplicable: " & (ClearingApplicable & "").Trim, Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
 				End If
 				If GetShortValue(rsMain.Rows(0)("CityCode")) <> CityCode Then
 					bDataChanged = True
-					myChangeHistory.AddChanges(9999, iBatchID, "GovernmentHead", "CityCode", CStr(GetShortValue(rsMain.Rows(0)("CityCode"))), "Old CityCode : " & CStr(GetShortValue(rsMain.Rows(0)("CityCode"))), CStr(CityCode), "New CityCode: " & CStr(CityCode), Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
+					myChangeHistory.AddChanges(9999, iBatchID, "ClearingBranches", "CityCode", CStr(GetShortValue(rsMain.Rows(0)("CityCode"))), "Old CityCode : " & CStr(GetShortValue(rsMain.Rows(0)("CityCode"))), CStr(CityCode), "New CityCode: " & CStr(CityCode), Code, 0, WorkingDated, CorrectedOpr, CorrectedOpr, 1, CShort(CorrectedNode), System.DBNull.Value, Code, BankCode, Nothing, Nothing)
 				End If
 			End With
 
