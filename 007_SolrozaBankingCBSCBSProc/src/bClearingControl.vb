@@ -258,14 +258,14 @@ Public Class bClearingControl
                 'Create recordset for first time
                 rsMain = New DataTable
                 'To simplify, get the DB record also here itself
-                GetRecord(CShort(ClearingControlCode))
+                rsMain = myDB.GetRecord(CShort(ClearingControlCode), "")
             End If
 
             ' When the load finds no row, only insert mode supplies the row that FillRs writes to.
             ' An update with no loaded row throws at Rows(0).
             If UpdateMode = DataUpdateEnum.Insert Then
                 rsNew = rsMain.NewRow
-                rsMain.Rows.Add(rsNew)
+                rsMain.Rows.InsertAt(rsNew, 0)
             End If
 
             'Transfer properties to recordset
