@@ -346,6 +346,7 @@ Partial Public Class bClearingTransactions
                                    ObjTrnClgMultipleCrColl.GetRecords(BranchCode, lngRecNo, vrClgDate)
                                    If ObjTrnClgMultipleCrColl.Count > 0 Then
                                        If Not InsertMultiple_Cr_In_Daily(vrTotClgTpChq, vrTotClgTpAmt) Then
+                                           InsertUpdate = False
                                            GoTo ErrExit
                                        End If
                                    End If
