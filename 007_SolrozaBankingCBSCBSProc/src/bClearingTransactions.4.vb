@@ -457,8 +457,8 @@ InvalidStatus:
             ' credits of 400 and 600 match an Amount of 1000, but 900 fails.
             If Not IsNothing(ChkMultipleCr) Then
                 If TotalMultipleClgAmt <> Me.Amount Then
-                    ' This message replaces ErrorStr instead of appending to it.
-                    Me.ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0333") & "|" : assigned = False : GoTo InvalidStatus
+                    ' This message is appended to ErrorStr.
+                    Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0333") & "|" : assigned = False : GoTo InvalidStatus
                 End If
             End If
 
