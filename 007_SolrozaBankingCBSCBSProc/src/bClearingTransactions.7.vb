@@ -286,7 +286,7 @@ Partial Public Class bClearingTransactions
                             decChargeAmt = decChargeAmt + ReturnCharges
                         End If
                         '' updating the daily inserted record
-                        flgRetVal = DailyInsForPartyDrClgAmt_Return()
+                        flgRetVal = DailyInsForPartyDrClgAmt_Return() And flgRetVal
 
 
                         ' The party is not debited for a return charge on transfers, disbursements
@@ -296,19 +296,19 @@ Partial Public Class bClearingTransactions
                           VoucherType = VoucherTypesEnum.RDInstallment Then
 
                         Else
-                            flgRetVal = DailyInsForPartyDrChgAmt_Return(dblTempBCCPrtAmt)
+                            flgRetVal = DailyInsForPartyDrChgAmt_Return(dblTempBCCPrtAmt) And flgRetVal
                         End If
 
                         ''Check if was taken from Loans
                         If VoucherType = VoucherTypesEnum.LoanClgAchq Then
                             'Reversal of Loan Entries
-                            flgRetVal = LoanReturnEffects()
+                            flgRetVal = LoanReturnEffects() And flgRetVal
                             ''Mark Used amount in disb schedule
-                            flgRetVal = MarkUsedAmountInDisbSchd(2)
+                            flgRetVal = MarkUsedAmountInDisbSchd(2) And flgRetVal
                         End If
 
                         If VoucherType = VoucherTypesEnum.RDInstallment Then
-                            flgRetVal = ReverseRDInstlEffects()
+                            flgRetVal = ReverseRDInstlEffects() And flgRetVal
                         End If
 
                         ''check for int Transfer
@@ -417,7 +417,7 @@ Partial Public Class bClearingTransactions
                 ' The GL credit for the accumulated total is posted once, while handling the last
                 ' entry. It runs even when that entry was not found, and even when the total is 0.
                 If lngCtr = UBound(vrSelTrnInfo) - 1 Then
-                    flgRetVal = DailyInsForGLCrTotalClgAmt_Return(decTotalAmt)
+                    flgRetVal = DailyInsForGLCrTotalClgAmt_Return(decTotalAmt) And flgRetVal
                 End If
             Next
 
@@ -516,7 +516,7 @@ Partial Public Class bClearingTransactions
                     End If
 
 
-                    strEventMsg = "A/c :" & objDailyTransactions.AcNo & " Dr.Return Amount:" & Amount & " Clearing Type:" & ClgType & " Marked As Returned"
+                    strEventMsg = "A/c :" & objDailyTransactions.AcNo & " Dr.Return Amount:" & objDailyTransactions.Amount & " Clearing Type:" & ClgType & " Marked As Returned"
                     RaiseEvent PostCreditEvent(strEventMsg)
 
                 End With
