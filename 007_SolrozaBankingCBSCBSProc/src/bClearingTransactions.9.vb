@@ -31,6 +31,7 @@ Partial Public Class bClearingTransactions
         Dim blnOK As Boolean
         Dim VarLotArray As Object, VarTmpAry As Object
         Dim iLotSize As Integer, WkDate As Object, lngTmpTotalRec As Integer, lngTmpTotal As Decimal
+        Dim iCityLotSize As Integer
         Dim intTmpLotNo As Short, lngTmpFlag1 As Integer, lngTmpFlag2 As Integer
         Dim dClearingTr As dClearingTransactions
         Dim rcdOK As Boolean, row As DataRow
@@ -57,6 +58,7 @@ Partial Public Class bClearingTransactions
             End If
             cLotData = Nothing
 
+            iCityLotSize = iLotSize
             WkDate = FetchWorkingDate(lgBranchId)
 
             'lotdates are seperated by | as delimiter and stored in ascending order from dgLot
@@ -75,6 +77,7 @@ Partial Public Class bClearingTransactions
                     lngTmpTotalRec = Val(VarTmpAry(3)) 'Total_Rec
                     lngTmpFlag1 = Val(VarTmpAry(1)) 'flag1
                     lngTmpFlag2 = Val(VarTmpAry(2)) 'flag2
+                    iLotSize = iCityLotSize
 
                     ' When a date has fewer records than a full lot, the first lot shrinks to that
                     ' count.
