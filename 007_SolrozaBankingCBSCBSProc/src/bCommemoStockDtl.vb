@@ -23,7 +23,7 @@ Public Class bCommemoStockDtl
     Private mvarBalance As Decimal 'local copy
     Private mvarTellerCode As Int32 'local copy
     Private mvarAuto As Integer  'local copy
-    Private mvarLost As Int32
+    Private mvarLost As Decimal
     ''' <summary>
     ''' FillProperties and FillRs neither read nor write Auto in the row, so it only holds what the
     ''' caller sets.
