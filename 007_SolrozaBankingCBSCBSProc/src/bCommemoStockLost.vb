@@ -341,7 +341,7 @@ Public Class bCommemoStockLost
     ''' then the debit/credit voucher pair, then saving the record. pSpr is recorded as supervisor
     ''' and also as operator on both vouchers. The voucher amount is pAmt from the caller, not the
     ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing,
-    ''' the supervisor equals the entry operator, or the save fails.
+    ''' the supervisor equals the entry operator, the code is not in the master, or the save fails.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal, ByVal pBrCode As Integer) As Boolean
         Dim clsStockDt As New bCommemoStockDtl
@@ -366,12 +366,15 @@ Public Class bCommemoStockLost
                     ' Ledger account numbers are carried as Double throughout this class.
                     Dim SbLgr As Double
                     Dim LostPlAcno As Double
-                    ' If the master lookup fails, pCurr stays Nothing and both account numbers
-                    ' stay 0. Those values then flow into the branch lookup and the vouchers.
+                    ' If the master lookup fails, nothing is changed or saved and no vouchers
+                    ' are posted.
                     If clsBookMst.GetRecordCode(CommemoCode.ToString.Trim, Nothing) = True Then
                         pCurr = clsBookMst.Currency.ToString.Trim
                         LostPlAcno = clsBookMst.LostPLAcno
                         SbLgr = clsBookMst.BalanceGlAcno
+                    Else
+                        strError = "Commemorative Code Not Found|"
+                        Exit Function
                     End If
                     Dim BrInvAcNo As Double
                     If clsBranchWise.GetRecord(BranchCode, pCurr) Then
