@@ -353,6 +353,8 @@ Public Class bCommemoStockReturn
                 ' changes nothing.
                 If SPR = OPR Then
                     strError = "Entry Operator and Authoriser can not be same" & "|"
+                ElseIf Authorised = 1 Then
+                    strError = "Record Already Authorised" & "|"
                 Else
                     Authorised = 1
                     AuthoTime = Now
@@ -361,18 +363,22 @@ Public Class bCommemoStockReturn
                     ' cases.
                     Status = 0
                     
-                    ' When the code has no master record, Currency stays empty and GlAcno stays 0.
-                    ' The branch lookup below then runs with that empty currency.
+                    ' When the code has no master record, nothing is posted and strError is set.
                     If bMst.GetRecordCode(Me.CommemoCode.ToString.Trim) Then
                         Currency = bMst.Currency.ToString.Trim
                         GlAcno = bMst.BalanceGlAcno
+                    Else
+                        strError = "Commemorative Master Record Not Found" & "|"
+                        Return False
                     End If
 
 
-                    ' When this lookup finds nothing, SalUpBr_Account stays 0 and the postings
-                    ' still go ahead with it.
+                    ' When this lookup finds nothing, nothing is posted and strError is set.
                     If BranchObj.GetRecord(BranchCode, Currency) Then
                         SalUpBr_Account = BranchObj.ReceivedGLACNO
+                    Else
+                        strError = "Branch Currency Record Not Found" & "|"
+                        Return False
                     End If
                
                     ' The head office side uses pBrCode from the caller, while the branch side
