@@ -452,11 +452,11 @@ Public Class bCommission
 
             If UpdateMode = CBEnums.DataUpdateEnum.Insert Then
                 If rsMain Is Nothing Then rsMain = New DataTable
-                ' GetRecord replaces rsMain with the data layer's table, so NewRow creates a
-                ' row with that table's columns rather than with those of the empty table
-                ' created above. If a row is found, FillProperties overwrites this object's
-                ' properties with it.
-                Call GetRecord(CType(0, CBEnums.ChargesPatternIdEnum), PaternName, Slab)
+                ' rsMain is replaced with a copy of the data layer's table that holds its
+                ' columns but no rows, so NewRow creates a row with that table's columns
+                ' rather than with those of the empty table created above, and FillRs writes
+                ' into that new row. This object's properties are left as they are.
+                rsMain = clsMain.GetRecord(strChargesTP, shoChargesID, PaternName, Slab, "").Clone()
                 rsTemp = rsMain.NewRow()
                 rsMain.Rows.Add(rsTemp)
             End If
@@ -525,7 +525,7 @@ Public Class bCommission
                 rsTemp = rsMain.NewRow()
                 rsMain.Rows.Add(rsTemp)
 
-                Call GetChargesType_ID(CType(ChargesID, CBEnums.ChargesPatternIdEnum), strChargesTP, shoChargesID)
+                Call GetChargesType_ID(CType(pChargesPatternId, CBEnums.ChargesPatternIdEnum), strChargesTP, shoChargesID)
                 ChargesID = shoChargesID
                 ChgType = strChargesTP
                 ' Slabs are renumbered from 1 in row order whatever numbers they had before.
