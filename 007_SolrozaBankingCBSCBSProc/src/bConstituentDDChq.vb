@@ -340,8 +340,7 @@ Public Class bConstituentDDChq
 
             End If
 
-            ' In update mode rsMain must already hold the record from GetRecord. IsValid also
-            ' replaces rsMain when the number is found.
+            ' In update mode rsMain must already hold the record from GetRecord.
             FillRs()
             Result = rsData.InsertUpdateRecord(rsMain)
             If Result = True Then
@@ -385,11 +384,11 @@ Public Class bConstituentDDChq
             bConstituentBranch = New bConstituentBranch
             bConstituentBank = New bConstituentBank
 
-            ' When the number exists, this replaces rsMain and runs FillProperties, so every
-            ' property is overwritten with the stored record. The later checks then test the
-            ' stored values, not the ones the caller set. Any stored row with this number fails,
-            ' including the record being edited.
-            If GetRecordByInstrumentNumber(InstrumentNumber) Then
+            ' The number is looked up without touching rsMain or the properties, so the later
+            ' checks test the values the caller set. Any other stored row with this number fails;
+            ' the record being edited (same AutoID) is ignored.
+            Dim rsDup As DataTable = (New Solroza.Banking.CBS.CBSData.dConstituentDDChq).GetRecordByInstrumentNumber(InstrumentNumber)
+            If rsDup.Select("auto <> " & AutoID).Length > 0 Then
                 ErrorStr += GetBusinessMessage(BusinessResource.CommonResource, "Msg0391") & "|" 'Instrument Number Already Issue
                 Result = False
             End If
