@@ -192,6 +192,7 @@ Public Class bConstituentUsers
                     Exit Function
                 End If
                 Dim myDr As DataRow
+                rsMain.Rows.Clear()
                 myDr = rsMain.NewRow
                 rsMain.Rows.Add(myDr)
             End If
