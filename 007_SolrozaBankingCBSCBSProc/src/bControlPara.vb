@@ -107,7 +107,7 @@ Public Class bControlPara
 
             If obj.DBType = DataBaseTypeEnum.ORACLE Then
                 ' Each label is padded to ten characters. A type outside 1 to 5 gets ten spaces.
-                lSQL = "select Distinct FLDSIQType,  decode(FLDSIQType,1,'Limit Rate',2, 'Doc. Rate ',3,'Secu. Rate',4,'Insu. Rate',5,'QIS Rate  ','          ') as Description from FLDSIQRatePattern order by FLDSIQType"
+                lSQL = "select Distinct FLDSIQType as code,  decode(FLDSIQType,1,'Limit Rate',2, 'Doc. Rate ',3,'Secu. Rate',4,'Insu. Rate',5,'QIS Rate  ','          ') as Description from FLDSIQRatePattern order by FLDSIQType"
             ElseIf obj.DBType = DataBaseTypeEnum.SQLSERVER Then
                 lSQL = "select Distinct FLDSIQType as code , Case When FLDSIQType=1 Then 'Limit Rate' When FLDSIQType=2 then 'Doc. Rate ' When FLDSIQType=3 Then 'Secu. Rate' When FLDSIQType=4 Then 'Insu. Rate' When FLDSIQType=5 Then 'QIS Rate  ' else space(10) End as Description from FLDSIQRatePattern order by FLDSIQType"
             End If
