@@ -182,7 +182,7 @@ Public Class bControllingBranchMaster
             myData = New dControllingBranchMaster
             If rsMain Is Nothing Then
                 ' Loads a table with the right columns when none is held yet.
-                GetRecord(BranchCode)
+                rsMain = myData.GetRecord(BranchCode)
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
                 ' Replaces the loaded table before adding the new row. When branch 0 has no row,
