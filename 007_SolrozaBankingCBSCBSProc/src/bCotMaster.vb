@@ -104,11 +104,11 @@ Public Class bCotMaster
             ' Loads the pair's row first so that FillRs has a row to write on Update.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(OrgBranchCode, RespBranchCode)
+                rsMain = obj.GetRecord(OrgBranchCode, RespBranchCode, "")
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
-                ' FillRs writes row 0, which is this new row only when the table was empty.
-                rsMain.Rows.Add(rsMain.NewRow())
+                ' FillRs writes row 0, so the new row is placed first.
+                rsMain.Rows.InsertAt(rsMain.NewRow(), 0)
             End If
             FillRs()
             InsertUpdateRecord = obj.InsertUpdateRecord(rsMain)
