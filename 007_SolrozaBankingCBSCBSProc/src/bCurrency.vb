@@ -164,10 +164,10 @@ Public Class bCurrency
                     End If
                 End If
             End If
-            ' This sits outside the success check, so the new-currency entry is added whenever the
-            ' mode is 1 and the save did not throw. It uses the same process ID 9999 as
+            ' The new-currency entry is added only when the mode is 1 and the save reported
+            ' success. It uses the same process ID 9999 as
             ' RecordChanges.
-            If UpdateMode = 1 Then
+            If UpdateMode = 1 AndAlso InsertUpdateRecord = True Then
                 Call ADDChangeHistory(9999, "Currency", "NumCode", NumCode, "New Currency " & NumCode & "-" & mvarCode, NumCode, 0, mvarOperator, mvarSupervisor, 1, CorrectedNode, NumCode, 0, Nothing, AuthoNode, 0)
             End If
         Catch ex As Exception
@@ -1247,7 +1247,7 @@ Public Class bCurrency
     ''' Loads one currency by Code into rsMain and copies it into the properties. Returns False when
     ''' no row is found, but rsMain is still replaced by the empty result. NostroGLAcName is looked
     ''' up even when the account is 0. IncomeGLAcName is looked up only when the account is above 0,
-    ''' so a name from an earlier load stays in place otherwise.
+    ''' and is cleared otherwise.
     ''' </summary>
     Public Function GetRecord(ByVal pCode As String) As Boolean
         Dim objCurrency As CBSData.dCurrency
@@ -1261,6 +1261,8 @@ Public Class bCurrency
 
                 If mvarIncomeGLAcno > 0 Then
                     IncomeGLAcName = gAccountName(mvarIncomeGLAcno)
+                Else
+                    IncomeGLAcName = ""
                 End If
                 GetRecord = True
             End If
