@@ -413,7 +413,11 @@ Public Class bCurrencyChest : Inherits BusinessCommon
                 ' Loads rsMain from the DAL for key 0 so the new row gets the real columns; the
                 ' appended row is row 0, which FillRs writes, only when this lookup returns no
                 ' rows.
+                Dim dtPrev As DataTable = rsMain
                 GetRecord(0)
+                If rsMain Is Nothing Then
+                    rsMain = dtPrev.Clone()
+                End If
                 Dim rw As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(rw)
                 ' The chest number is taken before FillRs so the new row is saved with it.
@@ -458,9 +462,7 @@ Public Class bCurrencyChest : Inherits BusinessCommon
             ' saved, so dtChestTrans must hold the full set, not just the changes.
             DAL.DeleteExistingRecordsForChest(mChestAuto)
             InsertUpdateRecordTrans = DAL.InsertUpdateRecord(dtChestTrans)
-            ' Returns True whenever no exception occurs; the DAL result assigned above is
-            ' overwritten.
-            InsertUpdateRecordTrans = True
+            ' Returns the DAL result assigned above.
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
