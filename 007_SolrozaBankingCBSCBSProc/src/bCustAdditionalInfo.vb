@@ -480,8 +480,8 @@ Public Class bCustAdditionalInfo
             ' same number. A number is drawn even when no field turns out to differ.
             llngRunningCode = lobjRunningNumbers.NextNumber(RunningNumbersEnum.ChangeHistoryBatchID)
 
-            ' Only the fields checked below produce history. Code and IBAN are written by FillRs
-            ' but are never compared here, so a change to either is saved without a history entry.
+            ' Only the fields checked below produce history. Code is written by FillRs but is
+            ' never compared here, so a change to it is saved without a history entry.
             With rsMain
                 lstrTable = "custadditionalinfo"
                 Dim LRelatedtoBankStaff As Int16 = 0
@@ -502,6 +502,10 @@ Public Class bCustAdditionalInfo
                 ' spaces, is logged with its old and new text.
                 If IIf(IsDBNull(.Rows(0)("FatherName")), "", .Rows(0)("FatherName")) <> FatherName Then
                     lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "FatherName", IIf(IsDBNull(.Rows(0)("FatherName")), "", .Rows(0)("FatherName")), "Old  FatherName:" & IIf(IsDBNull(.Rows(0)("FatherName")), "", .Rows(0)("FatherName")), FatherName, "New  FatherName:" & FatherName, Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                    RecordChanges = True
+                End If
+                If IIf(IsDBNull(.Rows(0)("IBAN")), "", .Rows(0)("IBAN")) <> IBAN Then
+                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "IBAN", IIf(IsDBNull(.Rows(0)("IBAN")), "", .Rows(0)("IBAN")), "Old  IBAN:" & IIf(IsDBNull(.Rows(0)("IBAN")), "", .Rows(0)("IBAN")), IBAN, "New  IBAN:" & IBAN, Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0)("PlaceOfBrith")), "", .Rows(0)("PlaceOfBrith")) <> PlaceOfBrith Then
@@ -535,7 +539,7 @@ Public Class bCustAdditionalInfo
                 ' Flags are compared after a null column is mapped to 0, so null and 0 count as
                 ' the same value. In the history text, 0 shows as No and any other value as Yes.
                 If LRelatedtoBankStaff <> RelatedtoBankStaff Then
-                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "RelatedtoBankStaff", .Rows(0)("RelatedtoBankStaff"), "Old RelatedtoBankStaff Value:" & IIf(.Rows(0)("RelatedtoBankStaff") = 0, "No", "Yes"), RelatedtoBankStaff, "New RelatedtoBankStaff Value:" & IIf(RelatedtoBankStaff = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "RelatedtoBankStaff", .Rows(0)("RelatedtoBankStaff"), "Old RelatedtoBankStaff Value:" & IIf(LRelatedtoBankStaff = 0, "No", "Yes"), RelatedtoBankStaff, "New RelatedtoBankStaff Value:" & IIf(RelatedtoBankStaff = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0)("StaffName")), "", .Rows(0)("StaffName")) <> StaffName Then
@@ -559,7 +563,7 @@ Public Class bCustAdditionalInfo
                     RecordChanges = True
                 End If
                 If LDocReceOfArticleifIncor <> DocReceOfArticleifIncor Then
-                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "DocReceOfArticleifIncor", .Rows(0)("DocReceOfArticleifIncor"), "Old DocReceOfArticleifIncor Value:" & IIf(.Rows(0)("DocReceOfArticleifIncor") = 0, "No", "Yes"), DocReceOfArticleifIncor, "New DocReceOfArticleifIncor Value:" & IIf(DocReceOfArticleifIncor = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "DocReceOfArticleifIncor", .Rows(0)("DocReceOfArticleifIncor"), "Old DocReceOfArticleifIncor Value:" & IIf(LDocReceOfArticleifIncor = 0, "No", "Yes"), DocReceOfArticleifIncor, "New DocReceOfArticleifIncor Value:" & IIf(DocReceOfArticleifIncor = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0)("NatureOfBusiness")), "", .Rows(0)("NatureOfBusiness")) <> NatureOfBusiness Then
@@ -575,7 +579,7 @@ Public Class bCustAdditionalInfo
                     RecordChanges = True
                 End If
                 If LBoardResoluAuthoOpenOfAc <> BoardResoluAuthoOpenOfAc Then
-                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "BoardResoluAuthoOpenOfAc", .Rows(0)("BoardResoluAuthoOpenOfAc"), "Old BoardResoluAuthoOpenOfAc Value:" & IIf(.Rows(0)("BoardResoluAuthoOpenOfAc") = 0, "No", "Yes"), BoardResoluAuthoOpenOfAc, "New BoardResoluAuthoOpenOfAc Value:" & IIf(BoardResoluAuthoOpenOfAc = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+                    lobjChangeHistory.AddChanges(lobjCustomer.BranchCode, llngRunningCode, lstrTable, "BoardResoluAuthoOpenOfAc", .Rows(0)("BoardResoluAuthoOpenOfAc"), "Old BoardResoluAuthoOpenOfAc Value:" & IIf(LBoardResoluAuthoOpenOfAc = 0, "No", "Yes"), BoardResoluAuthoOpenOfAc, "New BoardResoluAuthoOpenOfAc Value:" & IIf(BoardResoluAuthoOpenOfAc = 0, "No", "Yes"), Code, 0, ldtmWorkingDate, lobjCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
                 If IIf(IsDBNull(.Rows(0)("LetterofRefeNoofMini")), "", .Rows(0)("LetterofRefeNoofMini")) <> LetterofRefeNoofMini Then
@@ -638,9 +642,8 @@ Public Class bCustAdditionalInfo
         Try
             lobjCustAdditonalInfo = New dCustAdditonalInfo
 
-            ' The result starts as True and is never set to False. An empty history table, or rows
-            ' that match no column, still return True. The data layer's save result is not
-            ' examined, so only an exception reports failure.
+            ' The result starts as True. An empty history table, or rows that match no column,
+            ' still return True. It becomes False when the data layer reports a failed save.
             ReverseCustAdditionalInfo = True
 
             If rsHist.Rows.Count > 0 Then
@@ -666,7 +669,7 @@ Public Class bCustAdditionalInfo
                                 ' Each matching history row is saved by its own call, so three
                                 ' history rows mean up to three separate saves. This method opens
                                 ' no transaction around them.
-                                lobjCustAdditonalInfo.InsertUpdateRecord(rsMain)
+                                If Not lobjCustAdditonalInfo.InsertUpdateRecord(rsMain) Then ReverseCustAdditionalInfo = False
                                 Exit For
                             End If
                         Next
