@@ -175,6 +175,7 @@ Public Class bCustCellDetails
                     Me.GetRecord(0, 0)
                 End If
                 If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                    rsMain.Rows.Clear()
                     rsMain.Rows.Add(rsMain.NewRow())
                 End If
                 ' An edit of a number that has no stored row falls back to adding one.
@@ -270,7 +271,7 @@ Public Class bCustCellDetails
                     bChange.AddChanges(Me.BranchCode, batchId, tblName, "CellNo", rsData.Item("CellNo").ToString(), oldVal, Me.CellNo, descr, Me.CustID, 0, Me.mvarEntryDate, Me.UserId, Me.UserId, 1, Me.TerminalID, DBNull.Value, CDbl(Me.CellNo), Me.CustID, Nothing, Nothing)
                     Rslt = True
                 End If
-                If rsData.Item("ProviderId") <> Me.ProviderId Then
+                If IIf(IsDBNull(rsData.Item("ProviderId")), 0, rsData.Item("ProviderId")) <> Me.ProviderId Then
                     oldVal = "Old Provider =" & rsData.Item("ProviderId").ToString()
                     descr = "New Provider =" & Me.ProviderId
                     bChange.AddChanges(Me.BranchCode, batchId, tblName, "Provider Id", rsData.Item("ProviderId").ToString(), oldVal, Me.ProviderId, descr, Me.CustID, 0, Me.mvarEntryDate, Me.UserId, Me.UserId, 1, Me.TerminalID, DBNull.Value, CDbl(Me.CellNo), Me.CustID, Nothing, Nothing)
