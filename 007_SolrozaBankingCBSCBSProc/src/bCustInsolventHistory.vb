@@ -258,6 +258,8 @@ Partial Public Class bCustInsolventHistory
                 AuthorityEntryStatus = IIf(IsDBNull(.Rows(0)("AuthorityEntryStatus")), 0, .Rows(0)("AuthorityEntryStatus"))
                 AuthoritySpr = IIf(IsDBNull(.Rows(0)("AuthoritySpr")), 0, .Rows(0)("AuthoritySpr"))
                 MarkInd = IIf(IsDBNull(.Rows(0)("MarkInd")), 0, .Rows(0)("MarkInd"))
+                EntryAuthorisedDate = IIf(IsDBNull(.Rows(0)("EntryAuthorisedDate")), System.DBNull.Value, .Rows(0)("EntryAuthorisedDate"))
+                AuthorityEntryAuthoDate = IIf(IsDBNull(.Rows(0)("AuthorityEntryAuthoDate")), System.DBNull.Value, .Rows(0)("AuthorityEntryAuthoDate"))
 
             End With
         Catch ex As Exception
