@@ -20,7 +20,7 @@ Public Class bCustNetBankLimits
     Private mvarWeeklyAmountLimit As Decimal
     Private mvarMonthlyAmountLimit As Decimal
     Private mvarYearlyAmountLimit As Decimal
-    Private mvarMobWeeklyAmountLimit As Int32
+    Private mvarMobWeeklyAmountLimit As Decimal
     Private mvarMobMonthlyAmountLimit As Decimal
     Private mvarMobYearlyAmountLimit As Decimal
     Private iBatchID As Int32
