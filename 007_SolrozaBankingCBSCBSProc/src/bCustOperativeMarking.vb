@@ -301,7 +301,7 @@ Public Class bCustOperativeMarking
                 ' The customer is marked operative before the request row is saved as authorised.
                 lCustData = New dCustomer
                 lOK = lCustData.MarkCustomerOperative(CustNo)
-                lOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                If lOK Then lOK = InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
             End If
             PassReject = lOK
         Catch ex As Exception
