@@ -16,11 +16,10 @@ Public Class bCustOtherBankDetails
     Private mvarBankName As String
     Private mvarBankAddress As String
     Private mvarStatus As Integer
-    Private mvarAcNumber As Double
+    Private mvarAcNumber As String
     Private rsMain As DataTable
     ''' <summary>
-    ''' Exposed as String but stored as Double, so the setter converts the text to a number. "00123"
-    ''' reads back as "123", and text that is not numeric throws on set.
+    ''' Exposed and stored as String, so the text is kept as given. "00123" reads back as "00123".
     ''' </summary>
     Public Property AcNumber() As String
         Get
@@ -119,7 +118,7 @@ Public Class bCustOtherBankDetails
                 .Rows(0).Item("BankName") = IIf(BankName = "", DBNull.Value, BankName)
                 .Rows(0).Item("BankAddress") = IIf(BankAddress = "", DBNull.Value, BankAddress)
                 .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
-                .Rows(0).Item("AcNumber") = IIf(AcNumber = 0, 0, AcNumber)
+                .Rows(0).Item("AcNumber") = IIf(AcNumber = "", 0, AcNumber)
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", gModuleName)
