@@ -186,7 +186,7 @@ Public Class bCustoemerSharesDetails
 				LimitNo = IIf(IsDBNull(.Rows(0).Item("LimitNo")), 0, .Rows(0).Item("LimitNo"))
 				ScriptCode = IIf(IsDBNull(.Rows(0).Item("ScriptCode")), "", .Rows(0).Item("ScriptCode"))
 				TotalShares = IIf(IsDBNull(.Rows(0).Item("TotalShares")), 0, .Rows(0).Item("TotalShares"))
-				EntryDate = IIf(IsDBNull(.Rows(0).Item("EntryDate")), DBNull.Value, .Rows(0).Item("EntryDate"))
+				EntryDate = IIf(IsDBNull(.Rows(0).Item("EntryDate")), Nothing, .Rows(0).Item("EntryDate"))
 				EntryNode = IIf(IsDBNull(.Rows(0).Item("EntryNode")), 0, .Rows(0).Item("EntryNode"))
 				Operator_Renamed = IIf(IsDBNull(.Rows(0).Item("Operator")), 0, .Rows(0).Item("Operator"))
 				Supervisor = IIf(IsDBNull(.Rows(0).Item("Supervisor")), 0, .Rows(0).Item("Supervisor"))
@@ -209,7 +209,7 @@ Public Class bCustoemerSharesDetails
                 .Rows(0).Item("LimitNo") = IIf(LimitNo = 0, DBNull.Value, LimitNo)
                 .Rows(0).Item("ScriptCode") = IIf(ScriptCode = "", DBNull.Value, ScriptCode)
                 .Rows(0).Item("TotalShares") = IIf(TotalShares = 0, DBNull.Value, TotalShares)
-                .Rows(0).Item("EntryDate") = IIf(IsNothing(EntryDate), DBNull.Value, EntryDate)
+                .Rows(0).Item("EntryDate") = IIf(IsNothing(EntryDate) OrElse mvarEntryDate = DateTime.MinValue, DBNull.Value, EntryDate)
                 .Rows(0).Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
                 .Rows(0).Item("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
                 .Rows(0).Item("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
@@ -410,7 +410,7 @@ Public Class bCustoemerSharesDetails
                             ' than the account's total drawing power. For example, -80000 against
                             ' a drawing power of 60000 gives an excess of 20000.
                             If Math.Abs(decPreClr) > decTotalDP Then
-                                decExcess = Math.Abs(decPreClr - decTotalDP)
+                                decExcess = Math.Abs(decPreClr) - decTotalDP
                             End If
                         End If
                         ' Each account adds one entry in the form
@@ -442,7 +442,7 @@ Public Class bCustoemerSharesDetails
                 ' account is written out here.
                 If decPreClr < 0 Then
                     If Math.Abs(decPreClr) > decTotalDP Then
-                        decExcess = Math.Abs(decPreClr - decTotalDP)
+                        decExcess = Math.Abs(decPreClr) - decTotalDP
                     End If
                 End If
                 StrMsg = StrMsg & dblPreAc & "^" & StrPartyName & "^" & decStockValue & "^" & decTotalDP & "^" & decPreClr & "^" & decExcess & "|"
@@ -477,7 +477,7 @@ Public Class bCustoemerSharesDetails
             dtMain = objData.GetAcListForDPCalculation(lgBranchId)
             If dtMain.Rows.Count Then
                 For Each drMain In dtMain.Rows
-                    If dblPreAc <> drMain("Acno") And dblPreAc > 0 And intPreLimitNo <> drMain("LimitNumber") And intPreLimitNo > 0 Then
+                    If (dblPreAc <> drMain("Acno") Or intPreLimitNo <> drMain("LimitNumber")) And dblPreAc > 0 And intPreLimitNo > 0 Then
 
                         dtLimtMaster = objLimit.GetRecord(dblPreAc, intPreLimitNo, Nothing)
                         If dtLimtMaster.Rows.Count Then
@@ -529,6 +529,7 @@ Public Class bCustoemerSharesDetails
             objLimit = Nothing
             dtMain = Nothing
             dtLimtMaster = Nothing
+            UpdateDPToPartyAc = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateDPToPartyAc", g_modName)
         End Try
