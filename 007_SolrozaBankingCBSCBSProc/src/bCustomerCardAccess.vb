@@ -641,7 +641,7 @@ Public Class bCustomerCardAccess
                         ' until one matches. With 30 columns and 5 history rows that is up to
                         ' 150 GetFieldCode calls. Exit For stops at the first matching column.
                         For lByte = 0 To rsMain.Columns.Count - 1
-                            lbytFieldCode = objChangeHistory.GetFieldCode("BankCreditLine", rsMain.Columns(lByte).ColumnName)
+                            lbytFieldCode = objChangeHistory.GetFieldCode("CustomerCardAccess", rsMain.Columns(lByte).ColumnName)
                             If lbytFieldCode = lRow("FieldCode") Then
                                 ' OldValue is written into the column as it comes from the
                                 ' history row, with no conversion here.
@@ -783,11 +783,11 @@ Public Class bCustomerCardAccess
                     objChangeHistory.AddChanges(BranchCode, iBatchID, lTableName, "Entrytime", .Rows(0).Item("Entrytime"), "Old Entrytime:" & .Rows(0).Item("Entrytime"), Entrytime, "New Entrytime:" & Entrytime, Auto, 0, lnow, OperatorId, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
-                If Val(.Rows(0).Item("NewCardReqAuto")) <> NewCardReqAuto Then
+                If Val(.Rows(0).Item("NewCardReqAuto") & "") <> NewCardReqAuto Then
                     objChangeHistory.AddChanges(BranchCode, iBatchID, lTableName, "NewCardReqAuto", .Rows(0).Item("NewCardReqAuto"), "Old NewCardReqAuto:" & .Rows(0).Item("NewCardReqAuto"), NewCardReqAuto, "New NewCardReqAuto:" & NewCardReqAuto, Auto, 0, lnow, OperatorId, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
-                If Val(.Rows(0).Item("status")) <> Status Then
+                If Val(.Rows(0).Item("status") & "") <> Status Then
                     objChangeHistory.AddChanges(BranchCode, iBatchID, lTableName, "Status", .Rows(0).Item("Status"), "Old Status:" & .Rows(0).Item("Status"), Status, "New Status:" & Status, Auto, 0, lnow, OperatorId, 0, 0, 0, DBNull.Value, Auto, 0, Nothing, Nothing)
                     RecordChanges = True
                 End If
