@@ -55,11 +55,13 @@ Public Class bCustomerCreditLineColl
                         Optional ByVal pNonFundAmt As Object = 0, Optional ByVal pUsedNonFundAmt As Object = 0, Optional ByVal pGuaranteeMode As Object = 1) As Boolean
 
         ' Each line's key is the count before adding plus one, as text. With 3 lines held, the new
-        ' key is "4". If a line already holds that key, the collection raises and the error is
-        ' rethrown.
+        ' key is "4". If a line already holds that key, the next unused number is taken instead.
         Dim lCrLineNo As Short = Count + 1
         Dim objCustCR As bCustomerCreditLine
         Try
+            Do While mcolCustCrColl.Contains(CStr(lCrLineNo))
+                lCrLineNo += 1
+            Loop
             objCustCR = New bCustomerCreditLine
 
             With objCustCR
