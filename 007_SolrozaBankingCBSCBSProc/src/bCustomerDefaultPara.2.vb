@@ -414,11 +414,11 @@ Partial Public Class bCustomerDefaultPara
     End Property
     Public Property SecToDate() As Short
         Get
-            SecToDate = mvarSecFromDate
+            SecToDate = mvarSecToDate
 
         End Get
         Set(ByVal value As Short)
-            mvarSecFromDate = value
+            mvarSecToDate = value
         End Set
     End Property
     Public Property VisaNo() As Short
