@@ -32,8 +32,9 @@ Partial Public Class bCustomerDefaultPara
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
                 ' Loads the table for base type 0 only for its column layout; the returned table
-                ' replaces rsMain, and the result is ignored.
-                GetRecord(0)
+                ' replaces rsMain, and its rows are cleared.
+                rsMain = objDCDP.GetRecord(0)
+                rsMain.Clear()
 
                 rsTemp = rsMain.NewRow()
                 rsMain.Rows.Add(rsTemp)
