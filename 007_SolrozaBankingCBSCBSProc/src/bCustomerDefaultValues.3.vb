@@ -199,9 +199,9 @@ Partial Public Class bCustomerDefaultValues
             NomineesInfo = IIf(IsDBNull(.Rows(0)("NomineesInfo")) = True, 0, .Rows(0)("NomineesInfo"))
             MultipleRemarks = IIf(IsDBNull(.Rows(0)("MultipleRemarks")) = True, 0, .Rows(0)("MultipleRemarks"))
             SocietyDetails = IIf(IsDBNull(.Rows(0)("SocietyDetails")) = True, 0, .Rows(0)("SocietyDetails"))
-            ' SeniorCitizenMarkDate takes its value from the AuthoAgencyDate column, so the two
-            ' fields hold the same date after this method runs.
-            SeniorCitizenMarkDate = GetDateFromDB(.Rows(0)("AuthoAgencyDate"))
+            ' SeniorCitizenMarkDate takes its value from its own SeniorCitizenMarkDate column,
+            ' independently of AuthoAgencyDate.
+            SeniorCitizenMarkDate = GetDateFromDB(.Rows(0)("SeniorCitizenMarkDate"))
             ' SBTaxRatePattern, CustStatus, Purpose and Sector are coded values that fall back to
             ' 0. Any lookup on them must accept 0 as a possible value.
             SBTaxRatePattern = IIf(IsDBNull(.Rows(0)("SBTaxRatePattern")) = True, 0, .Rows(0)("SBTaxRatePattern"))
