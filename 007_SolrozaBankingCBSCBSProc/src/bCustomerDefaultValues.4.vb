@@ -217,7 +217,7 @@ Partial Public Class bCustomerDefaultValues
             .Rows(0).Item("NomineesInfo") = IIf(NomineesInfo = 0, DBNull.Value, NomineesInfo)
             .Rows(0).Item("MultipleRemarks") = IIf(MultipleRemarks = 0, DBNull.Value, MultipleRemarks)
             .Rows(0).Item("SocietyDetails") = IIf(SocietyDetails = 0, DBNull.Value, SocietyDetails)
-            .Rows(0).Item("SeniorCitizenMarkDate") = GetDateForDB(AuthoAgencyDate)
+            .Rows(0).Item("SeniorCitizenMarkDate") = GetDateForDB(SeniorCitizenMarkDate)
             .Rows(0).Item("SBTaxRatePattern") = IIf(SBTaxRatePattern = 0, DBNull.Value, SBTaxRatePattern)
             .Rows(0).Item("CustStatus") = IIf(CustStatus = 0, DBNull.Value, CustStatus)
             .Rows(0).Item("Purpose") = IIf(Purpose = 0, DBNull.Value, Purpose)
