@@ -238,6 +238,7 @@ Public Class bCustomerDelChnls
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 Dim r As DataRow
+                rsMain.Rows.Clear()
                 r = rsMain.NewRow
                 rsMain.Rows.Add(r)
             End If
