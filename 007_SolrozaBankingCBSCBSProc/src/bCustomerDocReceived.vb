@@ -288,15 +288,18 @@ Partial Public Class bCustomerDocReceived
                 mvarDocumentIssueDate = GetDateFromDB(.Item("DocumentIssueDate"))
                 mvarDocumentExpiryDate = GetDateFromDB(.Item("DocumentExpiryDate"))
                 mvarSigntoriesName = IIf(IsDBNull(.Item("SigntoriesName")), "", .Item("SigntoriesName"))
-                ' When ScanDoc is null the field is not cleared and keeps any image from an
-                ' earlier load, so reusing an instance can carry one customer's scan into
-                ' another's record. The IsNothing test never fires for a missing column, because
+                ' When ScanDoc or OldScanDoc is null the field is cleared, so no image from an
+                ' earlier load is kept. The IsNothing test never fires for a missing column, because
                 ' DataRow.Item throws for an unknown name instead of returning Nothing.
                 If Not IsNothing(.Item("scandoc")) AndAlso Not IsDBNull(.Item("ScanDoc")) Then
                     mvarScanDoc = CType(.Item("ScanDoc"), Byte())
+                Else
+                    mvarScanDoc = Nothing
                 End If
                 If Not IsNothing(.Item("OldScanDoc")) AndAlso Not IsDBNull(.Item("OldScanDoc")) Then
                     mvarOldScanDoc = CType(.Item("OldScanDoc"), Byte())
+                Else
+                    mvarOldScanDoc = Nothing
                 End If
             End With
         Catch ex As Exception
@@ -383,7 +386,7 @@ Partial Public Class bCustomerDocReceived
             FillRs(UpdateMode)
             InsertUpdateRecord = DCustomerDocReceived.InsertUpdateRecord(rsMain)
             ' This reloads the fields from the saved row. Zero or empty values that FillRs wrote
-            ' as null come back as 0 or "", and ScanDoc keeps its value when the row holds null.
+            ' as null come back as 0 or "", and ScanDoc is cleared when the row holds null.
             FillProperties()
             DCustomerDocReceived = Nothing
             If InsertUpdateRecord = True Then
