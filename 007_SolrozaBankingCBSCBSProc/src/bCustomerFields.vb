@@ -45,10 +45,10 @@ Public Class bCustomerFields
    Private Sub FillProperties()
       Try
          With rsMain
-            ' Null columns load as 0, so a missing Type reads back as 0, the same value FillRs
-            ' saves as null.
+            ' Null numeric columns load as 0 and a null FieldName as empty, so a missing Type reads
+            ' back as 0, the same value FillRs saves as null.
             Code = IIf(IsDBNull(.Rows(0)("Code")), 0, .Rows(0)("Code"))
-            FieldName = IIf(IsDBNull(.Rows(0)("FieldName")), 0, .Rows(0)("FieldName"))
+            FieldName = IIf(IsDBNull(.Rows(0)("FieldName")), "", .Rows(0)("FieldName"))
             Type = IIf(IsDBNull(.Rows(0)("Type")), 0, .Rows(0)("Type"))
          End With
       Catch ex As Exception
