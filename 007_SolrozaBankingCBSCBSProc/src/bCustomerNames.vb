@@ -340,7 +340,7 @@ Public Class bCustomerNames
 				End If
 				
 				If IIf(IsDBNull(.Rows(0)("MiddleNameLocal")), "", .Rows(0)("MiddleNameLocal")) <> MiddleNameLocal Then
-					oHistory.AddChanges(objCustomer.BranchCode, iBatchID, TrnDefi, "MiddleNameLocal", IIf(IsDBNull(.Rows(0)("MiddleNameLocal")), "", .Rows(0)("MiddleNameLocal")), "Old Residence MiddleNameLocal:" & IIf(IsDBNull(.Rows(0)("MiddleNameLocal")), "", .Rows(0)("MiddleNameLocal")), MiddleNameLocal, "New Residence MiddleNameLocal:" & MiddleNameLocal, Code, 0, CurrTime, 0, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
+					oHistory.AddChanges(objCustomer.BranchCode, iBatchID, TrnDefi, "MiddleNameLocal", IIf(IsDBNull(.Rows(0)("MiddleNameLocal")), "", .Rows(0)("MiddleNameLocal")), "Old Residence MiddleNameLocal:" & IIf(IsDBNull(.Rows(0)("MiddleNameLocal")), "", .Rows(0)("MiddleNameLocal")), MiddleNameLocal, "New Residence MiddleNameLocal:" & MiddleNameLocal, Code, 0, CurrTime, objCustomer.CorrectionOpr, 0, 0, 0, DBNull.Value, Code, 0, Nothing, Nothing)
 					RecordChanges = True
 				End If
 				
