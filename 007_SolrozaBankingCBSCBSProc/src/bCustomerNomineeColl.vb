@@ -78,8 +78,12 @@ Public Class bCustomerNomineeColl
         Try
             MyCustomerNominee = New bCustomerNominee
 
-            ' The key is the new position as text. With two entries, the third gets key "3".
+            ' The key is normally the new position as text. With two entries, the third gets key "3".
+            ' A number already in use as a key is skipped.
             lngMaxNum = Count + 1
+            Do While mcolCustNominees.Contains(CStr(lngMaxNum))
+                lngMaxNum = lngMaxNum + 1
+            Loop
 
             With MyCustomerNominee
                 .AutoID = MyCustNominee.AutoID
