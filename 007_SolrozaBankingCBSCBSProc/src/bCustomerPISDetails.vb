@@ -606,7 +606,7 @@ Public Class bCustomerPISDetails
                         blnTemp = True
                     End If
                     If IIf(IsDBNull(.Item("DateIncorporation")) = True, Date.MinValue, .Item("DateIncorporation")) <> DateIncorporation Then
-                        objChangeHistory.AddChanges(objCustomerPISDetails.BranchCode, dblModuleEvent, "customerpisdetails", "DateIncorporation", IIf(IsDBNull(.Item("DateIncorporation")) = True, Date.MinValue, .Item("DateIncorporation")), "Old DateIncorporation:" & IIf(IsDBNull(.Item("DateIncorporation")) = True, Date.MinValue, .Item("DateIncorporation")), DateIncorporation, "New DateIncorporation:" & DateIncorporation, CustNo, 0, tmpWorkingDate, Nothing, 0, 0, 0, DBNull.Value, CustNo, 0, Nothing, Nothing)
+                        objChangeHistory.AddChanges(objCustomerPISDetails.BranchCode, dblModuleEvent, "customerpisdetails", "DateIncorporation", IIf(IsDBNull(.Item("DateIncorporation")) = True, Date.MinValue, .Item("DateIncorporation")), "Old DateIncorporation:" & IIf(IsDBNull(.Item("DateIncorporation")) = True, Date.MinValue, .Item("DateIncorporation")), DateIncorporation, "New DateIncorporation:" & DateIncorporation, CustNo, 0, tmpWorkingDate, objCustomerPISDetails.OperatorId, 0, 0, 0, DBNull.Value, CustNo, 0, Nothing, Nothing)
                         blnTemp = True
                     End If
                     If IIf(IsDBNull(.Item("PaidupCapital")) = True, 0, .Item("PaidupCapital")) <> PaidupCapital Then
@@ -638,7 +638,7 @@ Public Class bCustomerPISDetails
                         blnTemp = True
                     End If
                     If IIf(IsDBNull(.Item("AcNo")) = True, 0, .Item("AcNo")) <> AcNo Then
-                        objChangeHistory.AddChanges(objCustomerPISDetails.BranchCode, dblModuleEvent, "customerpisdetails", "AcNo", IIf(IsDBNull(.Item("AcNo")) = True, "", .Item("AcNo")), "Old AcNo:" & IIf(IsDBNull(.Item("AcNo")) = True, "", .Item("AcNo")), AcNo, "New AcNo:" & AcNo, CustNo, 0, tmpWorkingDate, objCustomerPISDetails.OperatorId, 0, 0, 0, DBNull.Value, CustNo, 0, Nothing, Nothing)
+                        objChangeHistory.AddChanges(objCustomerPISDetails.BranchCode, dblModuleEvent, "customerpisdetails", "AcNo", IIf(IsDBNull(.Item("AcNo")) = True, 0, .Item("AcNo")), "Old AcNo:" & IIf(IsDBNull(.Item("AcNo")) = True, 0, .Item("AcNo")), AcNo, "New AcNo:" & AcNo, CustNo, 0, tmpWorkingDate, objCustomerPISDetails.OperatorId, 0, 0, 0, DBNull.Value, CustNo, 0, Nothing, Nothing)
                         blnTemp = True
                     End If
                 End With
