@@ -59,13 +59,17 @@ Public Class bCustomerRemarksColl
     End Function
 
     ''' <summary>
-    ''' Each item is keyed by its 1-based position at the time it is added, stored as a string.
+    ''' Each item is keyed by its 1-based position at the time it is added, stored as a string;
+    ''' a key already held is skipped for the next free number.
     ''' </summary>
     Public Function Add(ByVal pAuto As Object, ByVal pBranchCode As Integer, ByVal pCustNo As Integer, ByVal pRemark As Object, ByVal pRemType As Object, ByVal pStatus As Short) As Boolean
         Dim objTemp As bCustomerRemarks
         Dim xCount As Short
 
         xCount = Count + 1
+        Do While mcolRemarks.Contains(CStr(xCount))
+            xCount = xCount + 1
+        Loop
 
         Try
             objTemp = New bCustomerRemarks
