@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Holds the collateral detail entries of one credit line as a 1-based VB Collection, keyed by
-''' the item's position at the time it was added. SecDataObj is the staging object that Add
+''' a number that no other held item uses. SecDataObj is the staging object that Add
 ''' copies from.
 ''' </summary>
 Public Class bCustomerSecDataColl
@@ -147,9 +147,12 @@ Public Class bCustomerSecDataColl
         Dim I_SecurityObj As bCustomerSecurityData
         Try
             I_SecurityObj = New bCustomerSecurityData
-            ' The key is the current count plus one, for example "3" when two items are held.
-            ' Collection.Add throws if that key is already in use.
+            ' The key starts at the current count plus one, for example "3" when two items are
+            ' held, and moves up past any key that is already in use.
             iCtrIndex = CType(Me.Count + 1, Short)
+            Do While mcolSecDataColl.Contains(CStr(iCtrIndex))
+                iCtrIndex = CType(iCtrIndex + 1, Short)
+            Loop
             With I_SecurityObj
                 '------------------------------------------
                 .CustNo = SecDataObj.CustNo
