@@ -137,8 +137,8 @@ Public Class bCustomerSecurityMaster
 
 
     ''' <summary>
-    ''' Untyped so it can take any value. The setter converts it with CDate, so it accepts only
-    ''' values CDate can read as a date.
+    ''' Untyped so it can take any value. The setter converts it with CDate, treating DBNull as an
+    ''' empty date, so otherwise it accepts only values CDate can read as a date.
     ''' </summary>
     Public Property EffectiveDate()
 
@@ -147,7 +147,7 @@ Public Class bCustomerSecurityMaster
         End Get
 
         Set(ByVal Value)
-            mvarEffectiveDate = CDate(Value)
+            mvarEffectiveDate = CDate(IIf(IsDBNull(Value), Nothing, Value))
         End Set
     End Property
 
@@ -158,7 +158,7 @@ Public Class bCustomerSecurityMaster
         End Get
 
         Set(ByVal Value)
-            mvarRenewalDate = CDate(Value)
+            mvarRenewalDate = CDate(IIf(IsDBNull(Value), Nothing, Value))
         End Set
     End Property
 
@@ -472,7 +472,7 @@ Public Class bCustomerSecurityMaster
                 .Rows(0).Item("SecurityCode") = IIf(SecurityCode = 0, DBNull.Value, SecurityCode)
                 .Rows(0).Item("SecurityValue") = IIf(SecurityValue = 0, DBNull.Value, SecurityValue)
                 .Rows(0).Item("EffectiveDate") = IIf(IsDateNull(EffectiveDate), DBNull.Value, EffectiveDate)
-                .Rows(0).Item("RenewalDate") = IIf(IsNothing(RenewalDate), DBNull.Value, RenewalDate)
+                .Rows(0).Item("RenewalDate") = IIf(IsDateNull(RenewalDate), DBNull.Value, RenewalDate)
                 .Rows(0).Item("Margin") = IIf(Margin = 0, DBNull.Value, Margin)
                 .Rows(0).Item("DrawingPower") = IIf(DrawingPower = 0, DBNull.Value, DrawingPower)
                 .Rows(0).Item("UsedAmount") = IIf(UsedAmount = 0, DBNull.Value, UsedAmount)
@@ -801,10 +801,9 @@ Public Class bCustomerSecurityMaster
                 If dtSecurityDispList.Rows.Count > 0 Then
                     curSecRemainingAmt = 0
                     For Each dr In dtSecurityDispList.Rows
-                        ' Column 1 of the display list is summed after CInt, so each amount is
-                        ' rounded to a whole number with banker's rounding: 100.5 gives 100 and
-                        ' 101.5 gives 102. An amount outside Integer range throws.
-                        curSecRemainingAmt = curSecRemainingAmt + CInt(dr.Item(1))
+                        ' Column 1 of the display list is summed after CDec, so each amount
+                        ' keeps its fractional part.
+                        curSecRemainingAmt = curSecRemainingAmt + CDec(dr.Item(1))
                     Next
 
                     ' The total is compared only when it is positive. Data rows of 90000 and 60000
