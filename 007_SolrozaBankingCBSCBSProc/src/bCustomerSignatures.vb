@@ -160,9 +160,13 @@ Public Class bCustomerSignatures
                 Authorised = IIf(IsDBNull(.Rows(0).Item("Authorised")), 0, .Rows(0).Item("Authorised"))
                 If Not IsDBNull(rsMain.Rows(0)("sign")) Then
                     mvarSign = CType(Me.rsMain.Rows(0)("sign"), Byte())
+                Else
+                    mvarSign = Nothing
                 End If
                 If Not IsDBNull(rsMain.Rows(0)("photo")) Then
                     mvarPhoto = CType(Me.rsMain.Rows(0)("photo"), Byte())
+                Else
+                    mvarPhoto = Nothing
                 End If
                 Status = IIf(IsDBNull(.Rows(0).Item("Status")), 0, .Rows(0).Item("Status"))
                 Operator_Renamed = IIf(IsDBNull(.Rows(0).Item("Operator")), 0, .Rows(0).Item("Operator"))
