@@ -572,8 +572,8 @@ Public Class bCustomerTypeControl
             If IsForMobile = 1 Then
                 blnExists = objData.CheckDuplicateIsForMobile(Me.CustomerType)
                 If blnExists Then
-                    ' This message is appended to ErrorStr, while the earlier checks replace it.
-                    ErrorStr &= " Another customer type already exists for Mobile |"
+                    ' This message replaces ErrorStr, as the earlier checks do.
+                    ErrorStr = " Another customer type already exists for Mobile |"
                     IsValid = False
                     Exit Function
                 End If
