@@ -140,7 +140,7 @@ Public Class bDDAsciiImpLog
                 ConstituentBankCode = IIf(IsDBNull(.Rows(0)("ConstituentBankCode")), 0, .Rows(0)("ConstituentBankCode"))
                 ConstituentBranchCode = IIf(IsDBNull(.Rows(0)("ConstituentBranchCode")), 0, .Rows(0)("ConstituentBranchCode"))
                 BranchCode = IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode"))
-                ImportDate = IIf(IsDBNull(.Rows(0)("ImportDate")), System.DBNull.Value, .Rows(0)("ImportDate"))
+                ImportDate = IIf(IsDBNull(.Rows(0)("ImportDate")), Nothing, .Rows(0)("ImportDate"))
                 ImportFileName = IIf(IsDBNull(.Rows(0)("ImportFileName")), "", .Rows(0)("ImportFileName"))
                 TotalRecords = IIf(IsDBNull(.Rows(0)("TotalRecords")), 0, .Rows(0)("TotalRecords"))
                 ProcessedRecords = IIf(IsDBNull(.Rows(0)("ProcessedRecords")), 0, .Rows(0)("ProcessedRecords"))
