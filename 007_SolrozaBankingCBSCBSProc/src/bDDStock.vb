@@ -148,7 +148,7 @@ Public Class bDDStock
         Dim objData As New dDDStock
         Try
             objData = New dDDStock
-            rsMain = objData.GetRecord(BranchCode, StartNo, "", Nothing)
+            rsMain = objData.GetRecord(BranchCode, StartNo, "", dt)
             If rsMain.Rows.Count <> 0 Then
                 FillProperties()
                 GetRecord = True
@@ -185,6 +185,7 @@ Public Class bDDStock
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 GetRecord(Me.BranchCode, Me.Startingnumber)
                 drow = rsMain.NewRow()
+                If rsMain.Rows.Count = 0 Then rsMain.Rows.Add(drow)
             End If
 
             FillRs()
