@@ -265,7 +265,7 @@ Partial Public Class bDailyTransactions
                         IsValidDraftPayment = False
                         Exit Function
                     ElseIf Me.TrnProcessType = TransProcessEnum.Authorisation AndAlso Me.CheckDDPaidInAuthorisedLst(.RemBranchCode, .InstrumentAlpha, .InstrumentNumber) Then
-                        Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0186"), objDrPaid.BranchCode) & "|"
+                        Me.ErrorStr = Me.ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0186"), Me.mvarBranchCode) & "|"
                         IsValidDraftPayment = False
                         Exit Function
                     End If
