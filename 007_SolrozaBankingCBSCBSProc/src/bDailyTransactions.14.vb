@@ -289,7 +289,7 @@ Partial Public Class bDailyTransactions
                                     ' IsPANNoReqd is set True only on the two missing-PAN
                                     ' failures. It is reset to False at the start of every check.
                                     IsPANNoReqd = True
-                                    ErrorStr = ErrorStr & "Please enter PAN No,DD Amount > PAN Transfer Amount:" & GenRemitData.TRFLimitForPAN
+                                    ErrorStr = ErrorStr & "Please enter PAN No,DD Amount > PAN Transfer Amount:" & GenRemitData.TRFLimitForPAN & "|"
                                     Return False
 
                                 End If
