@@ -103,8 +103,8 @@ Partial Public Class bDailyTransactions
 					Else
 						rsMain = objTrans.GetRecord(mvarBranchCode, CDate(mvarTrnDate), mvarAuto, "", Nothing)
 						If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then
-							ReturnValue = False
 							ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0242") & "|"
+							Return False
 						End If
 					End If
 
@@ -424,7 +424,7 @@ Partial Public Class bDailyTransactions
 										Select Case VoucherType
 											Case VoucherTypesEnum.FixedDepositDuringDay, VoucherTypesEnum.FixedDepositRecurring
 												If IsNothing(Accounts.DepositMaster) Then
-													Accounts.DepositMaster.GetRecord(AcNo, DepositNumber, TrnFDOptionEnum.Oldest, Nothing, 0, 0)
+													Accounts.GetRecord(AcNo, DepositNumber, mvarPrematureIntRate, mvarPreMatRate, False, False)
 												End If
 												' A failed rewrite of the deposit master raises an
 												' error instead of returning False.
@@ -575,7 +575,7 @@ Partial Public Class bDailyTransactions
 				End If
 
 				If Not IsDBNull(IsChqOfConstituentBank) Then
-					If IsDBNull(IsChqOfConstituentBank) = True Then
+					If CBool(IsChqOfConstituentBank) = True Then
 						''Updation For TB
 						UpdateTrnSplForConstBankDDChq()
 					End If
