@@ -84,6 +84,8 @@ Partial Public Class bDailyTransactions
             ' An empty result leaves the return value False, with only Trn0248 in ErrorStr.
             If MyTable.Rows.Count = 0 Then
                 ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0248") & "|"
+                IsValidToken_MultipleDr = False
+                Exit Function
             Else
                 iCount = 0
                 bCashierOpen = False
