@@ -231,9 +231,11 @@ Partial Public Class bDailyTransactions
                     Auto = CInt(dtrTrns("Auto"))
                     vTrnDate = dtrTrns("TrnDate")
                     dtrTrns("cmexch") = 0
-                    If (_BankNature = BankNatureEnum.CBC) AndAlso dtrTrns("crdr") = 3 AndAlso (dtrTrns("vouchertype") = 20 OrElse dtrTrns("vouchertype") = 4) = False Then Continue For
                     With bRemitRecord
-                        If .GetRecord(lgBranchId, vTrnDate, Auto) = True Then
+                        ' As in the batch totals, CBC credit rows of voucher type 20 or 4 take no
+                        ' remittance commission or exchange.
+                        If (_BankNature = BankNatureEnum.CBC) AndAlso dtrTrns("crdr") = 3 AndAlso (dtrTrns("vouchertype") = 20 OrElse dtrTrns("vouchertype") = 4) Then
+                        ElseIf .GetRecord(lgBranchId, vTrnDate, Auto) = True Then
                             dtrTrns("cmexch") = .Exchange + .Commission
                             ' Service tax is the sum of charge types 1 and 2, taken out of the
                             ' commission, e.g. commission 118 with charges 18 gives commission 100
