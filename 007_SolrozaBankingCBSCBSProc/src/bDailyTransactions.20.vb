@@ -569,6 +569,8 @@ Partial Public Class bDailyTransactions
                                         If mvarAmount < 0 Then
                                             mOpExcessInt = Math.Abs(mvarAmount)
                                             mvarAmount = 0
+                                        Else
+                                            mOpExcessInt = 0
                                         End If
                                     End If
                                 End If
@@ -1264,11 +1266,10 @@ Post_DebitToAccount:
                             .InterestPaid = .InterestPaid + mvarInterestDebitToAccount
                             .PartWithdrawalPaid = .PartWithdrawalPaid + mvarInterestDebitToAccount
 
+                            .FiscalAmount = .FiscalAmount + mvarInterestCreditToAccount
+                            .CummulativeTax = .CummulativeTax + TaxAmount
+                            .YearlyTax = .YearlyTax + TaxAmount
                         End If
-
-                        .FiscalAmount = .FiscalAmount + mvarInterestCreditToAccount
-                        .CummulativeTax = .CummulativeTax + TaxAmount
-                        .YearlyTax = .YearlyTax + TaxAmount
 
                     End If
                 Else
@@ -1980,6 +1981,8 @@ Post_ExcessIntPayable:
                         End If
 
                         If mvarInterestProvisionDebitToPayable <> 0 Then
+                            mvarAcNo = mutualFundInterestPayableAc
+                            mvarDepositNumber = 0
                             mvarCrDr = TransactionNatureEnum.Debit
                             mvarAmount = mvarInterestProvisionDebitToPayable
                             mvarAuto = 0
