@@ -307,6 +307,7 @@ Partial Public Class bDailyTransactions
             ' The limit is cleared first, so a branch that is not found does not keep the previous
             ' branch's limit.
             RemmitBrDDIssueLmt = 0
+            blnRemitBranchInCoreBank = False
             objBr = New bBranchMaster
 
             With objBr
