@@ -59,7 +59,7 @@ Partial Public Class bDailyTransactions
                 mvarCurrencyCode = acCurrencyCode
             Else
                 If mvarCurrencyCode = "" Then
-                    gTerminalCurrency((mvarEntryNode))
+                    mvarCurrencyCode = gTerminalCurrency((mvarEntryNode))
                 End If
                 ' Falling back to the account currency makes the currencies equal, which skips the
                 ' conversion below.
@@ -84,7 +84,7 @@ Partial Public Class bDailyTransactions
                 If lBills.GetRecord(CPCSTrn.CPCSAuto) Then
                     TrnAmount = lBills.PurchaseAmount
                 Else
-                    ErrorStr = ErrorStr & " CPCS bills not found"
+                    ErrorStr = ErrorStr & " CPCS bills not found|"
                     Return False
                 End If
             Else
@@ -95,8 +95,7 @@ Partial Public Class bDailyTransactions
             ' the amount unconverted.
             If (acCurrencyCode <> mvarCurrencyCode) AndAlso (TrnProcessType = TransProcessEnum.Normal Or TrnProcessType = TransProcessEnum.Cleared) Then
                 'Currency Conversion
-                TrnAmount = GetTransAmtConverToAcCurrency((mvarAmount), strBaseCurr, mvarCurrencyCode, acCurrencyCode, lexchRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
-                WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0066") & "|"
+                TrnAmount = GetTransAmtConverToAcCurrency((TrnAmount), strBaseCurr, mvarCurrencyCode, acCurrencyCode, lexchRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0066"), VB6.Format((TrnAmount), "0.00"), VB6.Format(mvarCurrencyBuyingRate, "0.00"), VB6.Format(mvarCurrencySellingRate, "0.0000")) & "|"
 
             End If
@@ -217,7 +216,7 @@ Partial Public Class bDailyTransactions
                 ' The shortfall is recomputed from ClearBalance with the limit included. Example:
                 ' ClearBalance 1000, amount 5000, no freezing, limit 2000 and no flexi give -2000,
                 ' so BalanceShortAmt is 2000.
-                AvailableAmt = .ClearBalance - TrnAmount - .FreezingAmount + LimitAmt
+                AvailableAmt = If(_BankNature = BankNatureEnum.DistrictCentralCooperativeBank AndAlso myAccount.AccountType.IsBorrowerType = 1, -.ClearBalance, .ClearBalance) - TrnAmount - .FreezingAmount + LimitAmt
                 AvailableAmt = AvailableAmt + .FlexiBalance
                 ' This stays True even when a later step lets the debit pass.
                 mvarIsBalanceShort = True
@@ -307,7 +306,7 @@ Partial Public Class bDailyTransactions
         ' PreventDiscreationEntry = 1 are limited, using their passing level at the branch grade
         ' in the transaction currency.
         Dim lBranchGrade As Integer
-        Dim blnIsOverDraw As Boolean
+        Dim blnIsOverDraw As Decimal
         Dim PassingL As bPassingLevel
         Dim lOperatorObj As bUsers
         Dim AgainstClearingAmount As Decimal
