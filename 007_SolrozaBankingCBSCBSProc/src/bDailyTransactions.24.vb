@@ -81,7 +81,7 @@ Partial Public Class bDailyTransactions
             ' Forces both legs to post as an unusual transaction, as the existing comments note.
             Me.TrnProcessType = Enums.EnumClass.TransProcessEnum.UnusualTransaction   ' Force post
             ' The working date is used as cheque date only when the original had none.
-            If itemp1 = "" Then
+            If CStr(itemp1) = "" Then
                 Me.ChequeDate = itemp
             End If
 
@@ -152,7 +152,7 @@ Cleanup:
         Dim intRecCount As Integer
         Dim bRtn As Boolean
         Dim strData, strCrData, strDrData, strVchData, strTmpVchData As String
-        Dim InValidData As String = """"
+        Dim InValidData As String = ""
         Dim bRtnStatus As Boolean
         Dim vTrnData, vRowData, vDate As Object
         strCrData = ""
@@ -258,6 +258,7 @@ Cleanup:
                 vTemp = Split(strData, "|")
                 For intRecCount = 0 To UBound(vTemp)
                     vTemp1 = Split(vTemp(intRecCount), "^")
+                    If CStr(vTemp(intRecCount)) = "" Then Continue For
 
                     ' Val turns a non-numeric field into 0. A record with fewer than six "^"
                     ' fields makes vTemp1(5) throw.
@@ -329,6 +330,7 @@ Cleanup:
             'Check Waiver is available or not and get the percentage
 
             objChgWv = New bChargesWaiver
+            getWaivedCharges = crCalcAmount
             ' If Waiver is present then calculate the final amount
             If objChgWv.GetRecordByAcno_ChgType_Date(dblAcNo, vTrnDate, iChgType) = True Then
                 If objChgWv.Percentage > 0 Then
