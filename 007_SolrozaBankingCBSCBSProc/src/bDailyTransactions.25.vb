@@ -175,6 +175,7 @@ Partial Public Class bDailyTransactions
             ' returns False.
             If lgTotTakeFromAcs > 0 Then
                 AcNo = dblCrAcno
+                TrnDate = vTrnDate
                 CrDr = EnumClass.TransactionNatureEnum.CrLocalAcs
                 Amount = lgTotTakeFromAcs
                 TrnProcessType = EnumClass.TransProcessEnum.CBSGenerated
@@ -192,7 +193,7 @@ Partial Public Class bDailyTransactions
                 TrnAuto = 0
 
                 'Fund sweep charges deduction
-                lgFundSweepChgs = getFundsSweepChgs(dblDrAcno, BranchCode, TrnDate, lgTotTakeFromAcs, lgTempTransferChgs)
+                lgFundSweepChgs = getFundsSweepChgs(dblCrAcno, lgBranchCode, vTrnDate, lgTotTakeFromAcs, lgTempTransferChgs)
                 ' lgTempTransferChgs is filled by getFundsSweepChgs. The fee is posted only when
                 ' both it and the charge amount are positive.
                 If lgFundSweepChgs > 0 And lgTempTransferChgs > 0 Then
