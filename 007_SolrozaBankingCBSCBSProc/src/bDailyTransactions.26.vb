@@ -67,11 +67,11 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                         End With
                         ' The earlier loan entry, keyed by code and voucher type from Particulars,
                         ' is marked Status 1 before the reversal entry is inserted. The insert
-                        ' reuses this object, so fields not set here keep whatever GetRecord
-                        ' loaded.
+                        ' uses a fresh object, so fields not set here keep their defaults.
                         If objSplTrnTables.GetRecord(arr(0), Val(arr(1)), BranchCode) = True Then
                             objSplTrnTables.Status = 1
                             objSplTrnTables.InsertUpdateRecord(DataUpdateEnum.Update)
+                            objSplTrnTables = New bTrnLoanDetails
                         End If
                         With objSplTrnTables
                             .Acno = AcNo
