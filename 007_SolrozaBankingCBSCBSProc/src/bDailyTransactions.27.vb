@@ -126,7 +126,7 @@ Partial Public Class bDailyTransactions
                                                 ' With all components compared, received charges and
                                                 ' penal are left out of the excess before counting
                                                 ' instalments paid ahead.
-                                                Accounts.LoanDetails.PaidInstalment = Int(Accounts.LoanDetails.DueInstalment + (RecAmount - (Accounts.LoanDetails.RecCharges + Accounts.LoanDetails.RecPenal)) / Accounts.LoanDetails.InstalmentAmount)
+                                                Accounts.LoanDetails.PaidInstalment = Int(Accounts.LoanDetails.DueInstalment + (RecAmount - DueAmount - (Accounts.LoanDetails.RecCharges + Accounts.LoanDetails.RecPenal)) / Accounts.LoanDetails.InstalmentAmount)
                                             Else
                                                 Accounts.LoanDetails.PaidInstalment = Int(Accounts.LoanDetails.DueInstalment + (RecAmount - DueAmount) / Accounts.LoanDetails.InstalmentAmount)
                                             End If
