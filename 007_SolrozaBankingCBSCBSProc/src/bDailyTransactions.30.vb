@@ -204,7 +204,7 @@ Partial Public Class bDailyTransactions
                             dr("ActualDate") = TrnDate
                             DisburseForAllotment = DisburseForAllotment - (MaxDisAmt - ActualAmt)
                         Else
-                            dr("ActualAmount") += DisburseForAllotment
+                            dr("ActualAmount") = ActualAmt + DisburseForAllotment
                             dr("ActualDate") = TrnDate
                             DisburseForAllotment = 0
                         End If
@@ -269,10 +269,10 @@ Partial Public Class bDailyTransactions
                     Else
                         If InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0406"), TrnAuto))
+                            Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0407"), TrnAuto)
                             ' Clearing TrnAuto makes the credit leg insert as a new voucher
                             ' instead of reusing the debit leg's number.
                             TrnAuto = 0
-                            Particulars = String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0407"), TrnAuto)
                             ' The credit leg keeps the debit leg's amount, branch, dates, operator
                             ' and node. Only the account, nature, voucher type and system flag
                             ' change.
@@ -288,6 +288,7 @@ Partial Public Class bDailyTransactions
                                 If InsertUpdateRecord(DataUpdateEnum.Insert) Then
                                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0408"), TrnAuto))
                                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0359"), ScrollID))
+                                    MarkLoanCharges = True
                                 Else
                                     MarkLoanCharges = False
                                     ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0409") & "|"
@@ -380,6 +381,7 @@ Partial Public Class bDailyTransactions
                     .Status = 1
                 End With
             Else
+                MySplTrnObj = New bTrnSpl
                 With MySplTrnObj
                     .TrnNo = TrnAuto
                     .TrnDate = TrnDate
