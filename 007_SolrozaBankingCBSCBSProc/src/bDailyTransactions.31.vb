@@ -217,6 +217,7 @@ Partial Public Class bDailyTransactions
                   End With
                   ' The loan transaction row is saved with Status 1 whatever the voucher type.
                   .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
+                  DeleteLoanTransaction = True
                Else
                   DeleteLoanTransaction = False
                   ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0418")
@@ -269,7 +270,7 @@ CleanUp:
                   .PaidInstallment = .PaidInstallment - Int(Amount / .InstallmentAmount)
                   ' The paid date is rolled back only when no authorised records remain. A
                   ' blank previous date leaves the current date in place.
-                  If objDaily.GetCountofRDRecords(BranchCode, AcNo, TrnAuto, Authorised) = 0 Then
+                  If objDaily.GetCountofRDRecords(BranchCode, AcNo, TrnAuto, Enums.EnumClass.AuthoriseStatusEnum.Authorised) = 0 Then
                      objPrevPaidDate = objDaily.GetPreviousInstPaidDate(AcNo, DepositNumber, CDate(TrnDate))
                      If objPrevPaidDate <> "" Then
                         .InstallmentPaidDate = objPrevPaidDate
