@@ -153,9 +153,9 @@ Partial Public Class bDailyTransactions
                 ' deleted are not marked a second time.
                 If rsDetTD.Rows.Count <> 0 Then
                     Dim vWdl, vCAAuto
-                    vWdl = Split(rsDetTD.Rows.Count, "|")
-                    For FTDCtr = 0 To UBound(vWdl) - 1
-                        vCAAuto = Split(vWdl(FTDCtr), "^")
+                    vWdl = rsDetTD.Rows
+                    For FTDCtr = 0 To rsDetTD.Rows.Count - 1
+                        vCAAuto = Split(rsDetTD.Rows(FTDCtr)("Auto").ToString, "^")
                         ' The entry the caller is deleting is skipped; only its batch partners get
                         ' a delete request.
                         If Val(vCAAuto(0)) <> pMainAutoNo Then
