@@ -104,7 +104,7 @@ Partial Public Class bDailyTransactions
 
             If Not l_rec Is Nothing AndAlso l_rec.Rows.Count <> 0 Then
                 For Each dr In l_rec.Rows
-                    l_str = IIf(IsDBNull(dr!PaidInd) = True, "", IIf(Trim(dr!PaidInd) = "", "", dr!PaidInd))
+                    l_str = If(IsDBNull(dr!PaidInd) = True, "", If(Trim(dr!PaidInd) = "", "", dr!PaidInd))
                     ' A blank or null PaidInd means the whole record counts as a stop, whatever
                     ' the cheque number.
                     If l_str = "" Then
@@ -195,10 +195,10 @@ Partial Public Class bDailyTransactions
                         ' Both payment and receipt vouchers check the schedule number on the "DR"
                         ' side, each with its own remittance parameter.
                         l_blnValidSchNo = IsValidScheduleNumber(BranchCode, .ScheduleType, AcNo, "DR", RemittanceParam.MTTT_Pmt)
-                        If Not l_blnValidSchNo Then Exit Function
+                        If Not l_blnValidSchNo Then IsValidMTTTFORTransfer = False : Exit Function
                     Case VoucherTypesEnum.MTTT_TransferReceipt
                         l_blnValidSchNo = IsValidScheduleNumber(BranchCode, .ScheduleType, AcNo, "DR", RemittanceParam.MTTT_Rec)
-                        If Not l_blnValidSchNo Then Exit Function
+                        If Not l_blnValidSchNo Then IsValidMTTTFORTransfer = False : Exit Function
                 End Select
             End With
         Catch ex As Exception
