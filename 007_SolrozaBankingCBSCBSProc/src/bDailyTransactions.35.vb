@@ -400,6 +400,7 @@ Partial Public Class bDailyTransactions
                     End If
 
                     mvarAmount = Math.Abs(pcrTrnAmt - mvarAmount)
+                    mvarCurrencyAmount = mvarAmount
                     mvarParticulars = "Exchange Diff. Amount Against Cross Currency Trans# " & pRecordNo & ", Orig Amt: " & VB6.Format(pcrTrnAmt, "0.0000")
                     blnIsUpdateSuccess = InsertUpdateRecord(DataUpdateEnum.Insert)
                 End If
