@@ -83,11 +83,11 @@ Partial Public Class bDailyTransactions
                                             pTellerAmt = Math.Round(pTellerAmt, 2)
                                             ' ExtraApproveLimit widens both bounds. With min 1000,
                                             ' max 50000 and extra 500, a warning appears below
-                                            ' 1500 or above 50500. The entry stays valid either
+                                            ' 500 or above 50500. The entry stays valid either
                                             ' way.
-                                            If pTellerAmt < oTellerLimit.MinTellerLimit + oTellerLimit.ExtraApproveLimit Then
+                                            If pTellerAmt < oTellerLimit.MinTellerLimit - oTellerLimit.ExtraApproveLimit Then
                                                 WarningMessages = WarningMessages & _
-                                                    String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0576"), (oTellerLimit.MinTellerLimit + oTellerLimit.ExtraApproveLimit).ToString("0.00"))
+                                                    String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0576"), (oTellerLimit.MinTellerLimit - oTellerLimit.ExtraApproveLimit).ToString("0.00"))
                                             ElseIf pTellerAmt > oTellerLimit.MaxTellerLimit + oTellerLimit.ExtraApproveLimit Then
                                                 ' WarningMessages gets no "|" separator, unlike
                                                 ' ErrorStr.
