@@ -402,6 +402,7 @@ Partial Public Class bDailyTransactions
         Dim objBCTTTrans As bBCTTTransactions
         Try
             IsCalledFromBCTTTransactions = True
+            GenerateBCTTVouchers = True
             ' Nothing is posted unless the account, the payable account and the amount are all
             ' positive.
             If CDbl(pAcno) > 0 And CDbl(pPayableAcno) > 0 And CDec(pAmount) > 0 Then
@@ -464,10 +465,13 @@ Partial Public Class bDailyTransactions
                         End With
                         objBCTTTrans = Nothing
 
+                    Else
+                        GenerateBCTTVouchers = False
                     End If
+                Else
+                    GenerateBCTTVouchers = False
                 End If
             End If
-            GenerateBCTTVouchers = True
         Catch ex As Exception
             ' Exceptions are not rethrown from this method; any failure comes back as a False
             ' result.
