@@ -148,8 +148,8 @@ Partial Public Class bDailyTransactions
 
                     With PointerTrans
                         .BeneficiaryName = VarArrStr(0)
-                        ' With at most two parts only the beneficiary name is set.
-                        If UBound(VarArrStr) > 1 Then
+                        ' With fewer than sixteen parts only the beneficiary name is set.
+                        If UBound(VarArrStr) >= 15 Then
                             .BeneficiaryName = VarArrStr(0)
                             ' Fields are counted back from the last part, and that last part is
                             ' never read. With 17 parts UBound is 16, so part 0 is the beneficiary
@@ -261,6 +261,7 @@ Partial Public Class bDailyTransactions
 			
 			If dtbl.Rows.Count = 0 Then
 				lstrError = "A/c Not Found"
+				ErrorStr = lstrError & "|"
 				Return False
 			End If
 			
