@@ -109,6 +109,8 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                     If dtPayOrder.Rows.Count > 0 Then
                         lngAuto = dtPayOrder.Rows(0)("Auto")
 
+                    Else
+                        Exit Sub
                     End If
                     dtPayOrderDTL = objPayOrderDBC.GetPayOrderDBC(lngAuto, dtPayOrder.Rows(0)("TrnDate"))
                     ' A pay-order draft is created only when no pay-order row exists yet for this
@@ -157,6 +159,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 End If
             End If
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "UpdatePayOrder", g_modName)
         End Try
     End Sub
 
@@ -185,7 +188,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                 .Particulars = pTrnBuyRate & "|" & pTrnSellRate
                 blnisUpdate = .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
-            Return True
+            Return blnisUpdate
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateCrossCCyEntryInTrnSpl", g_modName)
         Finally
@@ -534,7 +537,9 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                             .Authorised = 0
                             .OperatorID = pOpr
                             .Supervisor = pOpr
-                            .InsertUpdateRecord(DataUpdateEnum.Insert)
+                            If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                                Return False
+                            End If
                         End With
 
                         Dim objLimitAcNo As New bLimitAccount
@@ -579,6 +584,7 @@ Partial Public Class bDailyTransactions : Inherits BusinessCommon : Implements I
                                 ' The cast to Short throws OverflowException for a credit line
                                 ' number above 32767.
                                 objTrans.InsertSBCATODEntry(pAutoNo, pBranchCode, pTrnDate, pAcno, .LimitNumber, CType(.CustCreditLineNo, Short), pOpr, pEntryNode, 1, 1)
+                                Return True
                             End If
                         End With
 
