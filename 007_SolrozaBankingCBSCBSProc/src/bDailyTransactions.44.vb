@@ -50,16 +50,13 @@ Partial Public Class bDailyTransactions
             pDebitBranch = objAccount.BranchCode
 
             If objAccount.BaseType <> 1 AndAlso objAccount.BaseType <> 2 AndAlso objAccount.BaseType <> 3 Then
-                If _BankNature <> BankNatureEnum.DDCC And _BankNature <> BankNatureEnum.NakkasiWala And _
-                    _BankNature <> BankNatureEnum.AutoSansthaNationalised And _BankNature <> BankNatureEnum.Coop Then
-                    If (_BankNature = BankNatureEnum.DDCC Or _BankNature = BankNatureEnum.NakkasiWala Or _
-                    _BankNature = BankNatureEnum.AutoSansthaNationalised Or _BankNature = BankNatureEnum.Coop) _
-                     And objAccount.BaseType = 4 Then
+                If (_BankNature = BankNatureEnum.DDCC Or _BankNature = BankNatureEnum.NakkasiWala Or _
+                _BankNature = BankNatureEnum.AutoSansthaNationalised Or _BankNature = BankNatureEnum.Coop) _
+                 And objAccount.BaseType = 4 Then
 
-                    Else
-                        ErrorStr = pDebitAcNo & " - " & GetBusinessMessage(BusinessResource.TransResource, "Trn0636")
-                        Return False
-                    End If
+                Else
+                    ErrorStr = pDebitAcNo & " - " & GetBusinessMessage(BusinessResource.TransResource, "Trn0636")
+                    Return False
                 End If
             End If
 
@@ -265,6 +262,7 @@ Partial Public Class bDailyTransactions
         Dim chgsubpattern As bChargesSubPattern
         Dim objChgCalc As bChargeCalc
         Dim objDailyDeposBookingRules As bDailyDepositControl
+        Dim blnLien As Boolean = False
 
         Try
             ' This is reset first, so every early return below reports a commission of 0.
@@ -307,6 +305,7 @@ Partial Public Class bDailyTransactions
             ' applies.
             If _BankNature = BankNatureEnum.NakkasiWala And Accounts.DepositMaster.Lien = 1 _
                     And objDailyAgent.CommPatternForLien <> "" And objDailyAgent.CommSubPatternNoForLien <> "" Then
+                blnLien = True
                 dcmComm = objChgCalc.GetRunTimeChgForPatternSubPattern(objDailyAgent.CollectionAccount, _
                             211, objDailyAgent.CommPatternForLien, objDailyAgent.CommSubPatternNoForLien, _
                             0, dcmAmount, dcmAmount, objDailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
@@ -318,7 +317,8 @@ Partial Public Class bDailyTransactions
             chgsubpattern = New bChargesSubPattern
             ' Rounding applies only when the sub-pattern record is found and its RoundOff1 is
             ' above zero. Otherwise the calculated commission is used unrounded.
-            If chgsubpattern.GetRecord(objDailyAgent.CommPattern, objDailyAgent.CommSubPatternNo, Nothing) = True AndAlso chgsubpattern.RoundOff1 > 0 Then
+            If chgsubpattern.GetRecord(IIf(blnLien, objDailyAgent.CommPatternForLien, objDailyAgent.CommPattern), _
+                    IIf(blnLien, objDailyAgent.CommSubPatternNoForLien, objDailyAgent.CommSubPatternNo), Nothing) = True AndAlso chgsubpattern.RoundOff1 > 0 Then
                 dcmComm = AmountRoundOff(dcmComm, chgsubpattern.RoundOff1, False)
             End If
 
