@@ -74,7 +74,7 @@ Partial Public Class bDailyTransactions
                 mvarCurrencyCode = sacTypeCurrency
             Else
                 If mvarCurrencyCode = "" Then
-                    gTerminalCurrency(mvarEntryNode)
+                    mvarCurrencyCode = gTerminalCurrency(mvarEntryNode)
                 End If
 
                 If mvarCurrencyCode = "" Then
@@ -98,7 +98,6 @@ Partial Public Class bDailyTransactions
 
                     CashAmount = GetTransAmtConverToAcCurrency(mvarAmount, sBranchBaseCurrency, mvarCurrencyCode, sacTypeCurrency, sChargeCurrency, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
 
-                    WarningMessages = WarningMessages & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0066") & "|"
                     WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0066"), VB6.Format(CashAmount, "0.00"), VB6.Format(mvarCurrencyBuyingRate, "0.00"), VB6.Format(mvarCurrencySellingRate, "0.0000")) & "|"
 
                 End If
@@ -552,6 +551,7 @@ Partial Public Class bDailyTransactions
                 oDRD = New dRDOtherDet
                 oDRD.updateAmountForTrn(pBranchCode, pTrnAuto, pTrnDate, (Me.Amount - curCommission - curLoanAmt))
             End If
+            GenerateOtherVouchers = True
 
 
         Catch ex As Exception
