@@ -107,8 +107,7 @@ Partial Public Class bDailyTransactions
             ' Conversion to the account currency happens only for Normal and JournalForeign
             ' processing.
             If strCurrencyCode <> mvarCurrencyCode AndAlso (TrnProcessType = TransProcessEnum.Normal Or TrnProcessType = TransProcessEnum.JournalForeign) Then
-                tmpAmt = GetTransAmtConverToAcCurrency(mvarAmount, strBaseCurrencyCode, mvarCurrencyCode, strCurrencyCode, dEquivalentRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
-                WarningMessages += GetBusinessMessage(BusinessResource.TransResource, "Trn0066") & "|"
+                tmpAmt = GetTransAmtConverToAcCurrency(tmpAmt, strBaseCurrencyCode, mvarCurrencyCode, strCurrencyCode, dEquivalentRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
                 WarningMessages += String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0066"), VB6.Format(tmpAmt, "0.00"), VB6.Format(mvarCurrencyBuyingRate, "0.00"), VB6.Format(mvarCurrencySellingRate, "0.0000")) & "|"
 
             End If
