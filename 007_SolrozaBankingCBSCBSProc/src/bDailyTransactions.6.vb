@@ -162,7 +162,7 @@ Partial Public Class bDailyTransactions
                                 End If
                             End With
                         Catch ex As Exception
-
+                            Throw
                         Finally
                             ' This runs even when the GoTo above leaves the Try block.
                             dBudgetAcNos = Nothing
@@ -186,7 +186,7 @@ Partial Public Class bDailyTransactions
                                 GoTo TrnInvalid
                             End If
                         ElseIf myAccount.GLPL.TrnAllow = 1 And (CrDr = EnumClass.TransactionNatureEnum.DebitContraPayment Or CrDr = EnumClass.TransactionNatureEnum.DebitContraReceipt Or CrDr = EnumClass.TransactionNatureEnum.DebitPayment) Then
-                            If (brGLCode.ClosingBalance + Amount) < 0 Then
+                            If (brGLCode.ClosingBalance - Amount) < 0 Then
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0658") & "|"
                                 blnValidAc = False
                                 GoTo TrnInvalid
@@ -321,7 +321,7 @@ Partial Public Class bDailyTransactions
                 End If
                 If Not objTrans.IsValidBankRefNo(mvarTrnDate, mvarTrnDate, PurposeCode, BankRefNo, IsNotVoiceBankingTrn, mvarTransactionCode) Then
                     blnValidAc = False
-                    ErrorStr = objTrans.strError
+                    ErrorStr = ErrorStr & objTrans.strError
                     GoTo TrnInvalid
                 Else
                     ' On success, any text left in strError is kept as a warning.
