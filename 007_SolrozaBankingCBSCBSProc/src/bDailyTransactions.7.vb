@@ -219,7 +219,7 @@ Partial Public Class bDailyTransactions
                                 ' Processing continues to the other checks.
                                 If DateDiff(DateInterval.Day, CDate(TrnDate), CDate(.DepositMaster.DepositDate)) = 0 Then
                                     If VoucherTakenFrom = ModuleTypesEnum.Recurring Then
-                                        ErrorStr = ErrorStr & "can not deposit first instllment from cashier window"
+                                        ErrorStr = ErrorStr & "can not deposit first instllment from cashier window" & "|"
                                         retValue = False
                                     End If
                                 End If
@@ -350,6 +350,7 @@ Partial Public Class bDailyTransactions
                         End If
                     Case VoucherTypesEnum.Certificate_Of_Deposit_Premature_Withdrawal_with_tds
                         If DepositNumber = 0 Then
+                            ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0080") & "|"
                             retValue = False
                         ElseIf .DepositMaster.Status = DepositStatusEnum.Matured And Not TrnProcessType = TransProcessEnum.Deletion Then
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0081") & "|"
