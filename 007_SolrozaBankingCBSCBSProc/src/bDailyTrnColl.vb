@@ -63,6 +63,9 @@ Public Class bDailyTrnColl
             Dim mDailyTransObj As New bDailyTransactions
 
             vNewRecNo = Count + 1
+            Do While mcolDailyTrn.Contains(CStr(vNewRecNo))
+                vNewRecNo = vNewRecNo + 1
+            Loop
             ' The collection stores MyObjDailyTrn itself. Call NewDailyTrnInit before filling the
             ' next item, or the same object is added twice.
             mDailyTransObj = MyObjDailyTrn
@@ -127,7 +130,7 @@ Public Class bDailyTrnColl
                 DailyTrnId = DailyTrnIds(I)
                 ' A fresh object per row keeps each added entry distinct.
                 NewDailyTrnInit()
-                If MyObjDailyTrn.GetRecord(BranchID, vTrnDate, lRecNo, Nothing, Nothing) Then
+                If MyObjDailyTrn.GetRecord(BranchID, vTrnDate, DailyTrnId, Nothing, Nothing) Then
                     Add()
                 End If
             Next I
