@@ -139,9 +139,8 @@ Partial Public Class bDayEndSweepMst
                 .Rows(0).Item("FromAcNo") = IIf(FromAcNo = 0, 0, FromAcNo)
                 .Rows(0).Item("ToAcNo") = IIf(ToAcNo = 0, 0, ToAcNo)
                 .Rows(0).Item("OPR") = IIf(OPR = 0, 0, OPR)
-                ' The column is rebuilt from the row's own current value. The EntryTime property
-                ' does not affect what is saved.
-                .Rows(0).Item("EntryTime") = GetDateForDB(.Rows(0).Item("EntryTime"))
+                ' The column is written from the EntryTime property.
+                .Rows(0).Item("EntryTime") = GetDateForDB(EntryTime)
                 .Rows(0).Item("Status") = IIf(Status = 0, 0, Status)
             End With
 
