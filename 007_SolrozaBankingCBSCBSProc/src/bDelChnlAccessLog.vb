@@ -190,12 +190,13 @@ Public Class bDelChnlAccessLog : Inherits BusinessCommon
         Try
 
             db = New dDelChnlAccessLog
-            If rsMain Is Nothing Then
+            If rsMain Is Nothing OrElse rsMain.Columns.Count = 0 Then
                 rsMain = New DataTable
                 GetRecord(0)
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
                 nRow = rsMain.NewRow()
+                rsMain.Rows.InsertAt(nRow, 0)
             End If
             FillRs()
             l_ReturnValue = db.InsertUpdateRecord(rsMain)
