@@ -1014,7 +1014,7 @@ Public Class bDelCnlHoRights
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ndr = rsMain.NewRow()
-                rsMain.Rows.Add(ndr)
+                rsMain.Rows.InsertAt(ndr, 0)
             End If
 
             ' FillRs must run before the table goes to the data layer, or the stale row values
