@@ -726,7 +726,7 @@ Public Class bDeliveryChannelRights
                 Me.GetRecord(0)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
-                rsMain.Rows.Add(rsMain.NewRow)
+                rsMain.Rows.InsertAt(rsMain.NewRow, 0)
             End If
 
             FillRs()
@@ -785,14 +785,14 @@ Public Class bDeliveryChannelRights
                             ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0470")
                             GoTo CleanUp
                         End If
-                    ElseIf Trim(UCase(.Level2)) = Trim(UCase(pUID)) Then
+                    ElseIf Trim(.Level2) <> "" AndAlso Trim(UCase(.Level2)) = Trim(UCase(pUID)) Then
                         If Trim(UCase(.Password2)) = Trim(UCase(pPWD)) Then
                             pLevel = 2
                         Else
                             ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0470")
                             GoTo CleanUp
                         End If
-                    ElseIf Trim(UCase(.Level3)) = Trim(UCase(pUID)) Then
+                    ElseIf Trim(.Level3) <> "" AndAlso Trim(UCase(.Level3)) = Trim(UCase(pUID)) Then
                         If Trim(UCase(.Password3)) = Trim(UCase(pPWD)) Then
                             pLevel = 3
                         Else
