@@ -849,7 +849,7 @@ ExitProc:
                                     rpPOComm = 0
                                 End If
                             Else
-                                MsgBox(GetBusinessMessage(BusinessResource.CommonResource, "Msg0500"))
+                                ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0500")
                                 GoTo ExitProc
                             End If
                         Else
@@ -947,7 +947,7 @@ ExitProc:
             l_dDeliveryChannels = New CBSData.dDeliveryChennels
             strResult = l_dDeliveryChannels.GetDepAccounts(pCustId)
 
-            If Trim(strResult.Rows.Count) = "" Then
+            If strResult.Rows.Count = 0 Then
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0509")
                 GoTo ExitProc
             End If
