@@ -453,7 +453,7 @@ Public Class bDenominationTransferHistory
     Private Sub FillProperties()
         With rsMain
             Auto_Renamed = IIf(IsDBNull(.Rows(0).Item("Auto")), 0, .Rows(0).Item("Auto"))
-            TrnDate = IIf(IsDBNull(.Rows(0).Item("TrnDate")), DBNull.Value, .Rows(0).Item("TrnDate"))
+            TrnDate = IIf(IsDBNull(.Rows(0).Item("TrnDate")), Nothing, .Rows(0).Item("TrnDate"))
             Amount = IIf(IsDBNull(.Rows(0).Item("Amount")), 0, .Rows(0).Item("Amount"))
             FromCashier = IIf(IsDBNull(.Rows(0).Item("FromCashier")), 0, .Rows(0).Item("FromCashier"))
             FPClosingBalance = IIf(IsDBNull(.Rows(0).Item("FPClosingBalance")), 0, .Rows(0).Item("FPClosingBalance"))
@@ -479,9 +479,9 @@ Public Class bDenominationTransferHistory
             Coin2 = IIf(IsDBNull(.Rows(0).Item("Coin2")), 0, .Rows(0).Item("Coin2"))
             Coin5 = IIf(IsDBNull(.Rows(0).Item("Coin5")), 0, .Rows(0).Item("Coin5"))
             Coin10 = IIf(IsDBNull(.Rows(0).Item("Coin10")), 0, .Rows(0).Item("Coin10"))
-            EntryTime = IIf(IsDBNull(.Rows(0).Item("EntryTime")), DBNull.Value, .Rows(0).Item("EntryTime"))
+            EntryTime = IIf(IsDBNull(.Rows(0).Item("EntryTime")), Nothing, .Rows(0).Item("EntryTime"))
             EntryNode = IIf(IsDBNull(.Rows(0).Item("EntryNode")), 0, .Rows(0).Item("EntryNode"))
-            AuthorisationTime = IIf(IsDBNull(.Rows(0).Item("AuthorisationTime")), DBNull.Value, .Rows(0).Item("AuthorisationTime"))
+            AuthorisationTime = IIf(IsDBNull(.Rows(0).Item("AuthorisationTime")), Nothing, .Rows(0).Item("AuthorisationTime"))
             AuthorisationNode = IIf(IsDBNull(.Rows(0).Item("AuthorisationNode")), 0, .Rows(0).Item("AuthorisationNode"))
             Operator_Renamed = IIf(IsDBNull(.Rows(0).Item("Operator")), 0, .Rows(0).Item("Operator"))
             Supervisor = IIf(IsDBNull(.Rows(0).Item("Supervisor")), 0, .Rows(0).Item("Supervisor"))
@@ -507,8 +507,9 @@ Public Class bDenominationTransferHistory
     Private Sub FillRs()
         With rsMain
             .Rows(0).Item("Auto") = IIf(Auto_Renamed = 0, DBNull.Value, Auto_Renamed)
-            ' The three date fields have no zero-to-null mapping. They are written as they stand,
-            ' so a date that was never set is stored as the default Date value rather than DBNull.
+            ' TrnDate has no zero-to-null mapping. It is written as it stands, so a date that was
+            ' never set is stored as the default Date value rather than DBNull. EntryTime and
+            ' AuthorisationTime are written as DBNull when they hold the default Date value.
             .Rows(0).Item("TrnDate") = TrnDate
             .Rows(0).Item("Amount") = IIf(Amount = 0, DBNull.Value, Amount)
             .Rows(0).Item("FromCashier") = IIf(FromCashier = 0, DBNull.Value, FromCashier)
@@ -535,9 +536,9 @@ Public Class bDenominationTransferHistory
             .Rows(0).Item("Coin2") = IIf(Coin2 = 0, DBNull.Value, Coin2)
             .Rows(0).Item("Coin5") = IIf(Coin5 = 0, DBNull.Value, Coin5)
             .Rows(0).Item("Coin10") = IIf(Coin10 = 0, DBNull.Value, Coin10)
-            .Rows(0).Item("EntryTime") = EntryTime
+            .Rows(0).Item("EntryTime") = IIf(EntryTime = Nothing, DBNull.Value, EntryTime)
             .Rows(0).Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
-            .Rows(0).Item("AuthorisationTime") = AuthorisationTime
+            .Rows(0).Item("AuthorisationTime") = IIf(AuthorisationTime = Nothing, DBNull.Value, AuthorisationTime)
             .Rows(0).Item("AuthorisationNode") = IIf(AuthorisationNode = 0, DBNull.Value, AuthorisationNode)
             .Rows(0).Item("Operator") = IIf(Operator_Renamed = 0, DBNull.Value, Operator_Renamed)
             .Rows(0).Item("Supervisor") = IIf(Supervisor = 0, DBNull.Value, Supervisor)
