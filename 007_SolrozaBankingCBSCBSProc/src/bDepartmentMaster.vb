@@ -118,7 +118,7 @@ Public Class bDepartmentMaster
 
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim dbr As DataRow = rsMain.NewRow
-                rsMain.Rows.Add(dbr)
+                rsMain.Rows.InsertAt(dbr, 0)
             End If
             FillRs()
             InsertUpdateRecord = vdbDept.InsertUpdateRecord(rsMain)
