@@ -29,13 +29,15 @@ Partial Public Class bDepositBooking
                 vsPrincipal3 = pObjAccount.LoanDetails.DuePrinciple - pObjAccount.LoanDetails.RecPrinciple
             ElseIf pObjAccount.BaseType = BaseTypeEnum.CashCredit Then
             End If
-            ' Arguments bind by position, so vsPenal3 receives the extra current interest
-            ' allocation, vsInterest3 the current interest allocation and vsReceivableNPAInt the
+            ' Arguments bind by position, so vsPenal3 receives the overdue and current extra
+            ' interest allocations, vsInterest3 the overdue and current interest allocations,
+            ' vsCharges3 the insurance and other charge allocations and vsReceivableNPAInt the
             ' NPA interest allocation. The trailing literals fill the optional ByRef slots, so the
             ' reversible interest and appraisal allocations are not read back here.
             Me.FillLoanRepaymentForBRISAREL(pObjAccount.AcNo, decVoucherAmt, pObjAccount, decDueXInt, decDueInt, decInsChg, decOtherChg, decCurXint, decCurInt, decPenal, decInterest, decAppChg, decRecPrinciple, "", pWorkingDate, 0, 0, 0)
-            vsPenal3 = decPenal
-            vsInterest3 = decInterest
+            vsCharges3 = decInsChg + decOtherChg
+            vsPenal3 = decCurXint + decPenal
+            vsInterest3 = decCurInt + decInterest
             vsReceivableNPAInt = decAppChg
             vsPrincipal3 = decRecPrinciple
         Catch ex As Exception
