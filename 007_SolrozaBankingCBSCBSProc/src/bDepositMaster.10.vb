@@ -246,9 +246,9 @@ Partial Public Class bDepositMaster
                 With InterestPaymentDetail
                     .BranchCode = Me.BranchCode
                     .Acno = Me.Acno
-                    ' Filled only when blank. The same InterestPaymentDetail instance is reused
-                    ' for every entry, so a name set earlier stays on later rows.
-                    If Trim(.PayToName & "") = "" Then .PayToName = Me.gAccountName(mArrayValues(0))
+                    ' Set for every entry, since the same InterestPaymentDetail instance is reused
+                    ' for each one.
+                    .PayToName = Me.gAccountName(mArrayValues(0))
                     .DepositNumber = Me.DepositNumber
                     .PayToAcno = mArrayValues(0)
                     .IntMat = 0
