@@ -127,17 +127,17 @@ Partial Public Class bDepositMaster
 
                 ' Same proportional split, applied to cumulative tax.
                 mPartWithdrawalTax = CType(Fix(((CummulativeTax - PartWithdrawalTax) * mPartWithAmount) / (DepositAmount - PartWithdrawal) + 0.5), Decimal)
-                If CummulativeTax - mPartWithdrawalTax < 0 Then PartWithdrawalTax = CummulativeTax
+                If CummulativeTax - mPartWithdrawalTax < 0 Then mPartWithdrawalTax = CummulativeTax
 
                 ' TDS at maturity has no earlier withdrawn portion to subtract, so the whole
                 ' amount is split.
                 mPartWithdrawalTdsMaturity = CType(Fix(((TdsMaturity) * mPartWithAmount) / (DepositAmount - PartWithdrawal) + 0.5), Decimal)
                 If TdsMaturity - mPartWithdrawalTdsMaturity < 0 Then
                     mPartWithdrawalTdsMaturity = TdsMaturity
-                    If MaturityAmount - mPartWithdrawalMaturity < 0 Then mPartWithdrawalMaturity = MaturityAmount
                 End If
                 If WithdrawalWithInterest Then
                     mPartWithdrawalMaturity = CType(Fix(((MaturityAmount - mPartWithdrawalMaturity) * mPartWithAmount) / (DepositAmount - PartWithdrawal) + 0.5), Decimal)
+                    If MaturityAmount - mPartWithdrawalMaturity < 0 Then mPartWithdrawalMaturity = MaturityAmount
                 Else
                     mPartWithdrawalMaturity = 0
                 End If
@@ -548,10 +548,10 @@ Partial Public Class bDepositMaster
                 mOpBalance = objBalances.GetOpBalOnDate(pdblAcNo, DateAdd(DateInterval.Day, 1, pEndDate))
             End If
             If pIsForRD Then
-                ' The result is never below that closing balance. The lower period minimum is
-                ' replaced by it.
+                ' The result is never above that closing balance. A higher period minimum is
+                ' replaced by it, and so is the 0 given for a period with no balance rows.
                 mMinBalance = objBalances.GetMinBalForAcNoPeriod(pdblAcNo, pCutOffDate, pEndDate, False)
-                If mMinBalance < mOpBalance Then
+                If mMinBalance > mOpBalance OrElse mMinBalance = 0 Then
                     mMinBalance = mOpBalance
                 End If
             Else
