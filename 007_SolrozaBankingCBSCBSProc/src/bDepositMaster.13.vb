@@ -88,9 +88,9 @@ Partial Public Class bDepositMaster
                     ' 3 months (Mar to Jun) rather than 2.
                     intMonths = CInt(DateDiff(DateInterval.Month, DateAdd(DateInterval.Day, -1, pCurDate), pCurProvDueDate))
 
-                    decIntAmount = CDec((CSng(dblBaselineBalance * intMonths) * pPrematureIntRate) / 1200)
+                    decIntAmount = CDec(((dblBaselineBalance * intMonths) * pPrematureIntRate) / 1200)
                 Else
-                    decIntAmount = CDec((CSng(dblBaselineBalance * intDays) * pPrematureIntRate) / 36500)
+                    decIntAmount = CDec(((dblBaselineBalance * intDays) * pPrematureIntRate) / 36500)
                 End If
 
                 pCurDate = DateAdd(DateInterval.Day, 1, pCurProvDueDate)
@@ -374,9 +374,10 @@ LoopForward:
             If mvarSchemeNature = "R" Then
                 Dim pMonths As Short
                 pMonths = 0
-                ' Counts calendar month boundaries crossed, and a working date before maturity
-                ' gives 0. Natures other than "R" get Nothing, which is 0 for Short.
+                ' Counts whole months from maturity to the working date, and a working date before
+                ' maturity gives 0. Natures other than "R" get Nothing, which is 0 for Short.
                 pMonths = DateDiff(DateInterval.Month, CDate(MaturityDate), CDate(WorkingDate))
+                If DateAdd(DateInterval.Month, pMonths, CDate(MaturityDate)) > CDate(WorkingDate) Then pMonths = pMonths - 1
                 If pMonths < 0 Then pMonths = 0
                 Return pMonths
             Else
@@ -525,6 +526,8 @@ LoopForward:
             intIntDays = CInt(DateDiff(DateInterval.Day, dtTemProvisionDate, lngEndDate))
             If intIntDays > 0 Then
                 decIntAmount = CDec((dblAmount * sngIntRate) * (intIntDays / 36500))
+            Else
+                decIntAmount = 0
             End If
             lngProvDueDate = DateAdd(DateInterval.Day, intIntDays, dtTemProvisionDate)
             intSno += 1
@@ -550,6 +553,9 @@ LoopForward:
             Throw LANVOVEXError(ex, "GenereRepaymentScheduleforNonCummFD", g_modName)
         Finally
             dRepPayInterestSchedule = Nothing
+            If Not (objAccountTypeBr Is Nothing) Then
+                objAccountTypeBr.Dispose()
+            End If
             objAccountTypeBr = Nothing
             objDepositMst = Nothing
             objCustomer = Nothing
