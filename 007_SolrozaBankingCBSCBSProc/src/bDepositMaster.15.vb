@@ -981,6 +981,18 @@ Partial Public Class bDepositMaster : Inherits BusinessCommon : Implements IDisp
                 cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "CustodyOperator", custodyOp, "Old CustodyOperator: " & custodyOp, CustodyOperator, "New CustodyOperator: " & CustodyOperator, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
             End If
 
+            If custodySup <> CustodySupervisor Then
+                blnRecorded = True
+
+                cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "CustodySupervisor", custodySup, "Old CustodySupervisor: " & custodySup, CustodySupervisor, "New CustodySupervisor: " & CustodySupervisor, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
+            End If
+
+            If cmi <> IsCustodyAuthorised Then
+                blnRecorded = True
+
+                cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "IsCustodyAuthorised", cmi, "Old IsCustodyAuthorised: " & cmi, IsCustodyAuthorised, "New IsCustodyAuthorised: " & IsCustodyAuthorised, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
+            End If
+
             ' CustodyRevokeDate follows the same IsDate rule as CustodyDate: a stored value
             ' that is not a date counts as "".
             If (revDate & "") <> (CustodyRevokeDate & "") Then
@@ -994,6 +1006,18 @@ Partial Public Class bDepositMaster : Inherits BusinessCommon : Implements IDisp
                 blnRecorded = True
 
                 cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "CustodyRevokeOperator", CustodyRevokeOp, "Old CustodyRevokeOperator: " & CustodyRevokeOp, CustodyRevokeOperator, "New CustodyRevokeOperator: " & CustodyRevokeOperator, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
+            End If
+
+            If CustodyRevokeSup <> CustodyRevokeSupervisor Then
+                blnRecorded = True
+
+                cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "CustodyRevokeSupervisor", CustodyRevokeSup, "Old CustodyRevokeSupervisor: " & CustodyRevokeSup, CustodyRevokeSupervisor, "New CustodyRevokeSupervisor: " & CustodyRevokeSupervisor, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
+            End If
+
+            If cchf <> IsCustodyRevokeAuthorised Then
+                blnRecorded = True
+
+                cHistory.AddChanges(BranchCode, intCrtnID, "depositmaster", "IsCustodyRevokeAuthorised", cchf, "Old IsCustodyRevokeAuthorised: " & cchf, IsCustodyRevokeAuthorised, "New IsCustodyRevokeAuthorised: " & IsCustodyRevokeAuthorised, Acno, DepositNumber, dteCurrDate, CorrOperator, 0, intNodeFlag, mNodeId, DBNull.Value, Acno, DepositNumber, EnumClass.AccountOpeningProcessEnum.DepositMaster, Nothing)
             End If
 
             If revNode <> RevokeNode Then
