@@ -106,7 +106,7 @@ Partial Public Class bDepositMaster
                     While NextDate <= WorkingDate And tempdate > PrevDate
                         m = m + 1
                         PrevDate = DateAdd(DateInterval.Month, m, CDate(mvarDepositDate))
-                        NextDate = PrevDate
+                        NextDate = DateAdd(DateInterval.Month, m + 1, CDate(mvarDepositDate))
                     End While
                 ElseIf mvarSchemeNature = "F" Or mvarSchemeNature = "M" Then
                     PrevDate = CDate(mvarDepositDate)
@@ -178,7 +178,7 @@ Partial Public Class bDepositMaster
                     q = DateAdd(DateInterval.Month, 1, p)
                     While q <= WorkingDate
                         i = i + 1
-                        q = DateAdd(DateInterval.Month, Months + i, CDate(DepositDate))
+                        q = DateAdd(DateInterval.Month, Months + i + 1, CDate(DepositDate))
                     End While
                     Return i
                 End If
