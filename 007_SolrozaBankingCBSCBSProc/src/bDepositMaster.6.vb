@@ -544,7 +544,7 @@ SKIP_MATURED_DEBIT:
                                 mvarInterestDebitToAccount = mvarInterestDebitToPayable
                                 ' Here the voucher exceeds principal plus interest. The
                                 ' remainder is recorded as renewal amount over maturity.
-                                mvarRenewAmtOverMaturity = TrnAmount - mvarInterestDebitToPayable - mvarAmountDebitCredit
+                                mvarRenewAmtOverMaturity = TrnAmount - mvarRenewAmtFromIntPayable - mvarAmountDebitCredit
                             End If
                         ElseIf TrnAmount <= mvarAmountDebitCredit Then
                             ' voucher amount provided covers part/full deposit amount
