@@ -142,9 +142,9 @@ Partial Public Class bDepositMaster
                 End If
 
                 If Me.mvarInterestProvisionDebitToPayable <> 0 Then
-                    ' Provision credit to payable goes to IntPayableAcNo, but the matching
-                    ' debit goes to OverdueIntAcno.
-                    VoucherNarration = VoucherNarration & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0535"), OverdueIntAcno, VB6.Format(Me.mvarInterestProvisionDebitToPayable, "#########0.00")) & "|"
+                    ' Provision credit to payable goes to IntPayableAcNo, and so does the
+                    ' matching debit.
+                    VoucherNarration = VoucherNarration & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0535"), IntPayableAcNo, VB6.Format(Me.mvarInterestProvisionDebitToPayable, "#########0.00")) & "|"
                 End If
 
                 If Me.mvarInterestProvisionCreditToPL <> 0 Then
