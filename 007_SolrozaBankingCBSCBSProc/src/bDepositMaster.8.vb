@@ -283,17 +283,17 @@ Partial Public Class bDepositMaster
                 IsConvValid = False
             End If
 
-            ' Here a lien blocks conversion unless it has a cancel date and CancelSpr is 0.
-            ' This is the opposite CancelSpr test from IsExtValid. The message replaces the
-            ' error text rather than appending to it.
+            ' Here a lien blocks conversion unless it has a cancel date and CancelSpr is nonzero.
+            ' This is the same CancelSpr test as IsExtValid. The message is appended to the
+            ' error text.
             If oLien.GetRecordAcno(Acno, (DepositNumber)) Then
                 If Not IsDateNull(oLien.CancelDate) Then
-                    If oLien.CancelSpr <> 0 Then
-                        mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0555")
+                    If oLien.CancelSpr = 0 Then
+                        mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0555")
                         IsConvValid = False
                     End If
                 Else
-                    mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0555")
+                    mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0555")
                     IsConvValid = False
                 End If
             End If
@@ -303,18 +303,18 @@ Partial Public Class bDepositMaster
                         ' ConversionAllows must be exactly 1. Any other value blocks the
                         ' conversion.
                         If oAccount.AccountType.ConversionAllows <> 1 Then
-                            mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0556")
+                            mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0556")
                             IsConvValid = False
                         End If
                     End If
                 Else
-                    mvarErrorStr = oAccount.ErrorStr
+                    mvarErrorStr = mvarErrorStr & oAccount.ErrorStr
                     IsConvValid = False
                 End If
             End If
 
             If ReceiptInCustody = 1 Then
-                mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0551")
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0551")
                 IsConvValid = False
             End If
 
@@ -387,9 +387,9 @@ lblContinue:
                 mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0560") & "|"
             End If
 
-            ' This assignment replaces any message gathered so far instead of appending to it.
+            ' This message is appended to any message gathered so far.
             If ReceiptInCustody = 1 Then
-                mvarErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0561")
+                mvarErrorStr = mvarErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0561")
                 IsValidDueDateChange = False
             End If
 
