@@ -58,6 +58,9 @@ Public Class bDisbursementColl
 		Try
 			
 			lCount = Count + 1
+			Do While mcolDisbColl.Contains(CStr(lCount))
+				lCount = lCount + 1
+			Loop
 			objNewMember = New bDisbursementSchedule
 			With objNewMember
 				.Acno = pAcNo
@@ -74,7 +77,7 @@ Public Class bDisbursementColl
 				' its default value.
 				If Not IsNothing(pBranchCode) Then .BranchCode = Val(pBranchCode)
 			End With
-			' The key is the member's 1-based position at the time it is added.
+			' The key is the member's 1-based position at the time it is added, or the next unused number.
 			mcolDisbColl.Add(objNewMember, CStr(lCount))
 			Add = True
 			objNewMember = Nothing
