@@ -293,7 +293,7 @@ Public Class bDocumentDetails
 
         Try
             ds = New dDocumentDetails
-            If rsMain Is Nothing Then ' if called from transaction processing then the record will not be present in rsMain
+            If rsMain Is Nothing OrElse rsMain.Columns.Count = 0 Then ' if called from transaction processing then the record will not be present in rsMain
                 rsMain = New DataTable
                 ' The record is reloaded by the current Acno and LimitNumber properties. The
                 ' Boolean result is not checked.
