@@ -341,7 +341,7 @@ Partial Public Class bECSMANDATE
 	
 	''' <summary>
 	''' Only row 0 is read. DBNull maps to 0 for numbers and "" for strings. The date fields take
-	''' the column value or DBNull.Value.
+	''' the column value, or DBNull.Value when null (Nothing for EffectiveDate and ValidUpTo).
 	''' </summary>
 	Private Sub FillProperties()
 		Dim RsTemp As DataTable
@@ -357,9 +357,9 @@ Partial Public Class bECSMANDATE
 			
 			MandateNo = IIf(IsDBNull(RsTemp.Rows(0).Item("MandateNo")), 0, RsTemp.Rows(0).Item("MandateNo"))
 			
-			EffectiveDate = IIf(IsDBNull(RsTemp.Rows(0).Item("EffectiveDate")), DBNull.Value, RsTemp.Rows(0).Item("EffectiveDate"))
+			EffectiveDate = IIf(IsDBNull(RsTemp.Rows(0).Item("EffectiveDate")), Nothing, RsTemp.Rows(0).Item("EffectiveDate"))
 			
-			ValidUpTo = IIf(IsDBNull(RsTemp.Rows(0).Item("ValidUpTo")), DBNull.Value, RsTemp.Rows(0).Item("ValidUpTo"))
+			ValidUpTo = IIf(IsDBNull(RsTemp.Rows(0).Item("ValidUpTo")), Nothing, RsTemp.Rows(0).Item("ValidUpTo"))
 			
 			LimitAmount = IIf(IsDBNull(RsTemp.Rows(0).Item("LimitAmount")), 0, RsTemp.Rows(0).Item("LimitAmount"))
 			
@@ -425,10 +425,10 @@ Partial Public Class bECSMANDATE
 			
             RsTemp.Rows(0).Item("MandateNo") = IIf(MandateNo() = 0, DBNull.Value, MandateNo())
 			
-            ' Both dates are written as they are, with no null mapping.
-            RsTemp.Rows(0).Item("EffectiveDate") = EffectiveDate
+            ' Both dates are written as they are; an unset date (loaded from null) is written as null.
+            RsTemp.Rows(0).Item("EffectiveDate") = IIf(EffectiveDate = Nothing, DBNull.Value, EffectiveDate)
 			
-            RsTemp.Rows(0).Item("ValidUpTo") = ValidUpTo
+            RsTemp.Rows(0).Item("ValidUpTo") = IIf(ValidUpTo = Nothing, DBNull.Value, ValidUpTo)
 			
             RsTemp.Rows(0).Item("LimitAmount") = IIf(LimitAmount() = 0, DBNull.Value, LimitAmount())
 			
