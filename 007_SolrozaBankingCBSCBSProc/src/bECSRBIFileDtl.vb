@@ -689,7 +689,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
                 End If
                 oDailyTrans.VoucherNumber = 1
                 ' The contra takes the side opposite the customer leg, so each pair balances.
-                If mCRDR = 66 Then
+                If mCRDR <> 22 Then
                     oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
                 Else
                     oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
@@ -1011,7 +1011,7 @@ Partial Public Class bECSRBIFileDtl : Inherits BusinessCommon
             ' The second leg reuses every field set for the first and changes only account, side
             ' and type, so both legs carry the same amount and particulars.
             oDailyTrans.AcNo = mECSGLAcNo
-            If lstrECSTransCode = 66 Then
+            If lstrECSTransCode <> 22 Then
                 oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.CashCredit
             Else
                 oDailyTrans.CrDr = EnumClass.TransactionNatureEnum.TransferDebit
