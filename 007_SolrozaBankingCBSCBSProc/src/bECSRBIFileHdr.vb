@@ -240,7 +240,7 @@ Public Class bECSRBIFileHdr : Inherits BusinessCommon
                 ' Edit mode needs rsMain to hold the row loaded by an earlier GetRecord, or
                 ' Rows(0) throws. BranchCode is reset from that row, so a changed BranchCode
                 ' property is not saved on edit.
-                BranchCode = rsMain.Rows(0)("BranchCode")
+                BranchCode = IIf(IsDBNull(rsMain.Rows(0)("BranchCode")), 0, rsMain.Rows(0)("BranchCode"))
                 nAuthorise = Authorised
 
                 ' An edit that is neither a pass nor a reject moves an unauthorised record (0)
