@@ -332,7 +332,10 @@ Public Class bFDBranchStock : Inherits BusinessCommon
                 ' Both steps must run before FillRs. The entry date comes from the branch's
                 ' working date, and IsValidWithHOStock sets FDAuto, which FillRs then writes.
                 DispatchEntryDate = FetchWorkingDate(BranchCode)
-                IsValidWithHOStock()
+                If Not IsValidWithHOStock() Then
+                    InsertUpdateRecord = False
+                    Exit Function
+                End If
                 ' The new row must exist before FillRs, because FillRs writes into Rows(0).
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
