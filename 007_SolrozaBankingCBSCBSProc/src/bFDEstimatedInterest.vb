@@ -510,6 +510,7 @@ Public Class bFDEstimatedInterest
         Dim mQuarter As Integer
         Dim pDateDue As Object
         Dim mFirstDateOfMonth As Date
+        Dim mPeriodStart As Date
 
         Try
             pDateDue = pDepositDate
@@ -533,14 +534,17 @@ Public Class bFDEstimatedInterest
             ' Party-quarter products count whole periods from the deposit date itself; all others
             ' fall due on fixed calendar period ends.
             If IsProvDateAsPerPartyQuarter(mAcType, mCurrency) = True Then
+                ' Later periods start the day after the previous due date, so count from that due date.
+                mPeriodStart = pDepositDate
+                If pDepositDate > DepositDate Then mPeriodStart = pDepositDate.AddDays(-1)
                 If mQuarter = 1 Then
-                    pDateDue = DateAdd(DateInterval.Month, 1, pDepositDate)
+                    pDateDue = DateAdd(DateInterval.Month, 1, mPeriodStart)
                 ElseIf mQuarter = 3 Then
-                    pDateDue = DateAdd(DateInterval.Month, 3, pDepositDate)
+                    pDateDue = DateAdd(DateInterval.Month, 3, mPeriodStart)
                 ElseIf mQuarter = 6 Then
-                    pDateDue = DateAdd(DateInterval.Month, 6, pDepositDate)
+                    pDateDue = DateAdd(DateInterval.Month, 6, mPeriodStart)
                 ElseIf mQuarter = 12 Then
-                    pDateDue = DateAdd(DateInterval.Month, 12, pDepositDate)
+                    pDateDue = DateAdd(DateInterval.Month, 12, mPeriodStart)
                 End If
             Else
                 If mQuarter = 1 Or mQuarter = 3 Then
@@ -656,21 +660,21 @@ Public Class bFDEstimatedInterest
                 DepositNumber = IIf(IsDBNull(dr.Item("DepositNumber")) = True, 0, dr.Item("DepositNumber"))
                 ReceiptNumber = IIf(IsDBNull(dr.Item("ReceiptNumber")) = True, "", dr.Item("ReceiptNumber"))
                 DepositAmount = IIf(IsDBNull(dr.Item("DepositAmount")) = True, 0, dr.Item("DepositAmount"))
-                DepositDate = IIf(IsDBNull(dr.Item("DepositDate")) = True, VariantType.Null, dr.Item("DepositDate"))
+                DepositDate = IIf(IsDBNull(dr.Item("DepositDate")) = True, Nothing, dr.Item("DepositDate"))
                 PeriodMonth = IIf(IsDBNull(dr.Item("PeriodMonth")) = True, 0, dr.Item("PeriodMonth"))
                 PeriodDays = IIf(IsDBNull(dr.Item("PeriodDays")) = True, 0, dr.Item("PeriodDays"))
                 InterestIndicator = IIf(IsDBNull(dr.Item("InterestIndicator")) = True, 0, dr.Item("InterestIndicator"))
                 InterestRate = IIf(IsDBNull(dr.Item("InterestRate")) = True, 0, dr.Item("InterestRate"))
                 InterestFrequency = IIf(IsDBNull(dr.Item("InterestFrequency")) = True, 0, dr.Item("InterestFrequency"))
                 MaturityAmount = IIf(IsDBNull(dr.Item("MaturityAmount")) = True, 0, dr.Item("MaturityAmount"))
-                MaturityDate = IIf(IsDBNull(dr.Item("MaturityDate")) = True, VariantType.Null, dr.Item("MaturityDate"))
+                MaturityDate = IIf(IsDBNull(dr.Item("MaturityDate")) = True, DBNull.Value, dr.Item("MaturityDate"))
 
                 ' The opening row is the deposit credited in full. Debit is never set, so it stays
                 ' at zero on every row.
                 Credit = DepositAmount
 
                 dtTrn = New System.Data.DataTable
-                dtTrn = cls.GetCRDRForFDEstimatedInterest(DepositDate, Acno, CInt(DepositNumber))
+                If Not IsDBNull(dr.Item("DepositDate")) Then dtTrn = cls.GetCRDRForFDEstimatedInterest(DepositDate, Acno, CInt(DepositNumber))
 
                 ' Payment mode comes from the first transaction row: CrDr 1 is cash and 2 is
                 ' clearing. Any other value, or no row at all, is shown as a transfer.
@@ -696,7 +700,9 @@ Public Class bFDEstimatedInterest
                 ' The opening row must be written before GetInterest so that it comes first in the
                 ' statement.
                 FillRs()
-                GetInterest()
+                If Not IsDBNull(dr.Item("DepositDate")) And Not IsDBNull(MaturityDate) Then
+                    GetInterest()
+                End If
             Next
 
             GetReport = dtData
