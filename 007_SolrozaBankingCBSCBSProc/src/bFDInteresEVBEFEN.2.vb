@@ -147,12 +147,16 @@ continue_at_noMaturityDate:
                     OpDay = 0
                     nTempIntDate = nFd
                     If objDeposit.PeriodMonth <> 0 Then
-                        ' Whole months by calendar month number. For example, 31 Jan to 1 Feb
-                        ' counts as 1.
+                        ' Whole months from nFd whose anniversary does not pass ToDate. For
+                        ' example, 31 Jan to 1 Feb counts as 0.
                         OpMonth = DateDiff(DateInterval.Month, nFd, ToDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)
                     End If
                     If OpMonth <> 0 Then
                         nTempIntDate = DateAdd(DateInterval.Month, OpMonth, nFd)
+                        If nTempIntDate > ToDate Then
+                            OpMonth = OpMonth - 1
+                            nTempIntDate = DateAdd(DateInterval.Month, OpMonth, nFd)
+                        End If
                     End If
 
                     ' Days in ToDate's month; LDay is indexed by month number 1 to 12.
@@ -170,7 +174,7 @@ continue_at_noMaturityDate:
                         ' count equal to the month length becomes one more month: 31 days in March
                         ' gives 1 month and 0 days.
                         OpDay = DateDiff(DateInterval.Day, nTempIntDate, ToDate, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                        If OpDay Mod pSInt = 0 Then
+                        If OpDay > 0 AndAlso OpDay Mod pSInt = 0 Then
                             OpMonth = OpMonth + 1
                             OpDay = OpDay - pSInt
                         End If
@@ -301,6 +305,7 @@ continue_at_noMaturityDate:
                             Call PostForCummPartyApply(vlngPostAcNo, vCurDBP, objAcData.BranchCode, 1)
                             Call PostForCummPaidApply(vlngPostAcNo, vCurDBP, objAcData.BranchCode, 3, 3, vCurDISTax)
                             Call AddRecToTDSMaster(vCurDBP, vCurDBP, vCurDISTax)
+                            objAcData.GetRecord(pAcNo, , 0)
                         End If
                     End If
                     ' This tests the running total vCurIntProv, not this deposit's provision. So a
