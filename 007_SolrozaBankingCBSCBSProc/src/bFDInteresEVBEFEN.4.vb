@@ -362,11 +362,9 @@ Partial Public Class bFDInteresEVBEFEN
                                         vCurIntDue = vCurIntDue + Math.Round(objDeposit.InterestAmount, 2)
                                         vCurIntProv = vCurIntProv + Math.Round(appintc, 2)
                                         vCurIntOpen = vCurIntOpen + Math.Round(objDeposit.InterestAmount, 2)
-                                        ' vCurIntProv is the running total over all deposits, not
-                                        ' this deposit's amount. Once any earlier deposit
-                                        ' provisioned a nonzero amount, this holds for every later
-                                        ' deposit too.
-                                        If vCurIntProv <> 0 And IsForTDSProjection = False And mvarFromDatacenter = True Then
+                                        ' The projection record is written only when this
+                                        ' deposit's own application is nonzero.
+                                        If Math.Round(appintc, 2) <> 0 And IsForTDSProjection = False And mvarFromDatacenter = True Then
                                             With objInterestProjection
                                                 .Acno = pAcNo
                                                 .DepositNumber = objDeposit.DepositNumber
