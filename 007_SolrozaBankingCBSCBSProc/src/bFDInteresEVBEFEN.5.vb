@@ -105,7 +105,7 @@ Partial Public Class bFDInteresEVBEFEN
             Dim rsDeposit As dDepositmaster
             Dim objTran As bDailyTransactions
             Dim i As Short
-            Dim vIntUOB_Provision As Short
+            Dim vIntUOB_Provision As Decimal
             Dim vintGLPaidAccount As Double
             Dim vintGLForInt As Double
             Dim vintGLPayableAccount As Double
@@ -177,10 +177,10 @@ Partial Public Class bFDInteresEVBEFEN
                         End If
                         bResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                         If pIsFromApplyPrg = True Then
-                            If bRevVch = True Then
-                                vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " (" & objTran.AcNo & ") Cr  " & pCurAmt & vbCrLf
+                            If .CrDr = TransactionNatureEnum.Credit Then
+                                vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " (" & objTran.AcNo & ") Cr  " & .Amount & vbCrLf
                             Else
-                                vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " (" & objTran.AcNo & ") Dr  " & pCurAmt & vbCrLf
+                                vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " (" & objTran.AcNo & ") Dr  " & .Amount & vbCrLf
                             End If
 
                         End If
@@ -191,7 +191,7 @@ Partial Public Class bFDInteresEVBEFEN
                         If bResult = True Then
                             With objTran
                                 If i = 1 Then
-                                    .CrDr = TransactionNatureEnum.Debit
+                                    .CrDr = IIf(bRevVch = True, TransactionNatureEnum.Credit, TransactionNatureEnum.Debit)
                                     .Particulars = " Paid A/c - Agg. Interest Provision for Branch " & pBrCode & " Scheme : " & objDeposit.Scheme
                                 Else
                                     .CrDr = TransactionNatureEnum.Credit
@@ -201,7 +201,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 .AcNo = vintGLForInt
                                 .DepositNumber = vcnt
                                 .TrnDate = WorkingDate
-                                .Amount = pCurAmt
+                                .Amount = IIf(i = 1, pCurAmt, vIntUOB_Provision)
                                 .VoucherType = VoucherTypesEnum.SystemVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.InterestProcessing
                                 .OperatorID = Operator_Renamed
@@ -216,10 +216,10 @@ Partial Public Class bFDInteresEVBEFEN
                                 End If
                                 bResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                                 If pIsFromApplyPrg = True Then
-                                    If bRevVch = True Then
-                                        vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " - (" & objTran.AcNo & ") Dr  " & pCurAmt & vbCrLf
+                                    If .CrDr = TransactionNatureEnum.Debit Then
+                                        vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " - (" & objTran.AcNo & ") Dr  " & .Amount & vbCrLf
                                     Else
-                                        vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " - (" & objTran.AcNo & ") Cr  " & pCurAmt & vbCrLf
+                                        vstrVchStr = vstrVchStr & gAccountName(objTran.AcNo) & " - (" & objTran.AcNo & ") Cr  " & .Amount & vbCrLf
                                     End If
 
                                 End If
@@ -467,9 +467,9 @@ Partial Public Class bFDInteresEVBEFEN
                     If vlngTDBatchNumber = 0 Then
                         vlngTDBatchNumber = .TDBatchNumber
                     End If
-                    ' In apply mode a second leg credits the TDS payable account, or the interest
+                    ' In apply mode a second leg posts to the TDS payable account, or the interest
                     ' payable account for code 1. It reuses the amount and branch already set on
-                    ' objTran. It is always a credit, whatever pCrDr or the sign was.
+                    ' objTran. It takes the side opposite to the first leg.
                     If pIsFromApplyPrg = True Then
                         .TrnType = 21
                         .AcNo = vintGLPaidAccount
@@ -482,7 +482,7 @@ Partial Public Class bFDInteresEVBEFEN
                                 GoTo CummPaidAplyExit
                             End If
                         End If
-                        .CrDr = TransactionNatureEnum.Credit
+                        .CrDr = IIf(.CrDr = TransactionNatureEnum.Credit, TransactionNatureEnum.Debit, TransactionNatureEnum.Credit)
                         ' Mid takes characters 5 to 7 of the account number as the account type
                         ' text.
                         .Particulars = " Agg. Trsf. of Interest from AcNo. -  :" & vintGLForInt & " for Branch " & pBrCode & " A/c Type : " & Mid(objDeposit.Acno, 5, 3)
