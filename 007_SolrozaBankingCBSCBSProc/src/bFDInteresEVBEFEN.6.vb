@@ -215,6 +215,7 @@ ExitForPaying:
                             ' The variable is reused as a string that collects "acno=pct / " pairs
                             ' for the contra narration, for example "102=50 / 103=50 / ".
                             aAcNoPCT = ""
+                            pCurAmt = pCurAmt + pCurAmtOverInt
 
                             ' Closed accounts, accounts that cannot be read, and the deposit's own
                             ' account get no entry. Their share is not posted anywhere else.
@@ -231,7 +232,6 @@ ExitForPaying:
                                     GoTo NextAccount
                                 End If
 
-                                pCurAmt = pCurAmt + pCurAmtOverInt
                                 ' The share is a plain percentage of the base with no rounding.
                                 ' For example, 900.00 at 25 gives 225.00. The percentages are not
                                 ' checked to add up to 100.
@@ -335,7 +335,7 @@ ExitForNonCumm:
                                     End If
                                     .Amount = lCurTotAmount
                                     .CrDr = TransactionNatureEnum.Debit
-                                    .Particulars = aAcNoPCT & "- Interest distributed into" & aAcNoPCT
+                                    .Particulars = objDeposit.Acno & "- Interest distributed into" & aAcNoPCT
                                     .TrnType = TransactionEnum.InterestPayCreditedForMember
                                     .TrnProcessType = TransProcessEnum.InterestProcessing
                                     If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
