@@ -165,7 +165,7 @@ Partial Public Class bFDInteresEVBEFEN
                     If objDeposit.GetRecord(pAcNo, vDepNumber, 0, Nothing, 0, 0) Then
 
                         'This case should not happen but for certainty this condition is applied.
-                        If Not IsDBNull(objDeposit.IsFwdChqIssued) And objDeposit.IsFwdChqIssued = 1 Then Continue For
+                        If Not IsDBNull(objDeposit.IsFwdChqIssued) AndAlso objDeposit.IsFwdChqIssued = 1 Then Continue For
 
                         ' A deposit with no deposit date, or one dated after IntDate, gets no
                         ' provision on this run.
@@ -437,10 +437,10 @@ Partial Public Class bFDInteresEVBEFEN
                                 ' and is valid. Otherwise it is debited from the deposit
                                 ' account set above.
                                 If TDS > 0 Then
-                                    If Not IsDBNull(objDeposit.TDSFromAcNo) And objDeposit.TDSFromAcNo <> 0 Then
+                                    If Not IsDBNull(objDeposit.TDSFromAcNo) AndAlso objDeposit.TDSFromAcNo <> 0 Then
                                         ' After this call objAccMaster holds the TDS account,
-                                        ' so the branch code, name and account number read
-                                        ' below come from that record.
+                                        ' so the branch code read below comes from that
+                                        ' record until the deposit account is loaded again.
                                         If objAccMaster.GetRecord(objDeposit.TDSFromAcNo, Nothing, 0, 0, True, True) Then
                                             If objAccMaster.IsValidAccount = True Then
                                                 Acd = objDeposit.TDSFromAcNo
@@ -459,6 +459,7 @@ Partial Public Class bFDInteresEVBEFEN
                                         AddRecToTDSMaster(TDS, TDS, vRatTDS)
 
                                     End If
+                                    objAccMaster.GetRecord(pAcNo, Nothing, 0, 0, True, True)
 
                                 End If
                             End If 'End of True for Cumm or nonc distribution
@@ -552,7 +553,8 @@ Partial Public Class bFDInteresEVBEFEN
                                     End If
                                     vPrnStr = vPrnStr & Space(5 - Len(CStr(vDepIntDay))) & vDepIntDay & " "
                                     vPrnStr = vPrnStr & Space(6 - Len(CStr(.InterestRate))) & .InterestRate & "% "
-                                    vPrnStr = vPrnStr & Space(63 - Len(CStr(.MaturityDate))) & CStr(.MaturityDate) & " "
+                                    Dim vMatDateStr As String = If(IsDBNull(.MaturityDate), "", CStr(.MaturityDate))
+                                    vPrnStr = vPrnStr & Space(63 - Len(vMatDateStr)) & vMatDateStr & " "
 
                                     vTotAcno = objAccMaster.AcNo
 
