@@ -76,8 +76,6 @@ Partial Public Class bFDInteresEVBEFEN
             ' GetInterestRate takes days before months, the reverse of FindRate's own parameter
             ' order.
             FindRate = GetFDRate.GetInterestRate(iPattern, dDate, dAmount, iDays, iMonths, iGetPreMatureRate)
-
-            FindRate = 0.0!
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FDInterestRate", g_modName)
         End Try
@@ -120,13 +118,12 @@ Partial Public Class bFDInteresEVBEFEN
             Do While mLoopFromDate <= pEndDt
 
                 mMonthStDate = mLoopFromDate
-                ' LDay is indexed by month number 1 to 12, so it needs at least 13 entries.
-                mMonthEndDate = CDate(CDate(mLoopFromDate).Year & "/" & CDate(mLoopFromDate).Month & "/" & LDay(CDate(mLoopFromDate).Month))
+                ' The month end comes from the calendar, so February ends on the 29th in a leap year.
+                mMonthEndDate = CDate(CDate(mLoopFromDate).Year & "/" & CDate(mLoopFromDate).Month & "/" & Date.DaysInMonth(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month))
 
-                ' Here a period ending on or after pEndDt counts as a part month. CalcRDDepInt
-                ' uses a strict greater-than, so a period ending exactly on pEndDt is a full month
-                ' there.
-                If mMonthEndDate >= pEndDt Then
+                ' Here, as in CalcRDDepInt, only a period ending after pEndDt counts as a part
+                ' month, so a period ending exactly on pEndDt is a full month.
+                If mMonthEndDate > pEndDt Then
                     If mIsPartMonth Then
                         mMonthEndDate = pEndDt
                     Else
@@ -141,7 +138,7 @@ Partial Public Class bFDInteresEVBEFEN
                     mMinBalAmt = GetMinBalBetweenDate(mLoopFromDate, mMonthEndDate, mMonthStDate, objDeposit.Acno, False, False)
                 End If
 
-                mTotalIntAmt = CSng(mTotalIntAmt) + (CSng(mMinBalAmt) * mIntRate / 1200)
+                mTotalIntAmt = mTotalIntAmt + (mMinBalAmt * CDec(mIntRate) / 1200)
 
 BMonth:
 
@@ -232,7 +229,7 @@ BMonth:
                 ' interest like principal.
                 TempMinBalAmt = TempMinBalAmt + mLastMonthTotalIntAmt
 
-                mIntAmt = (TempMinBalAmt * objDeposit.InterestRate) / 1200
+                mIntAmt = (TempMinBalAmt * CDec(mIntRate)) / 1200
 
                 mTotalIntAmt = mTotalIntAmt + mIntAmt
 
