@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums
 ' 50000 at level 2); two customers with an SB account each ask for a debit card, the request is
 ' authorised, the card bureau's answer entered and passed (the card is issued); each account gets
 ' ATM and internet rights with a transfer limit within or over the bank's, and an internet-banking
-' user with its limits.
+' user with its limits; a customer's channel login, checked by user id and password.
 Public Class CardJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -89,6 +89,30 @@ Public Class CardJobTests
             Assert.True(read.GetRecord(userId, CStr(acno)))
             Assert.Equal(granted, read.DayLimit1)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AChannelLoginNeedsTheCustomersUserIdAndPassword()
+        Client.Run(AddressOf LoginScenario)
+    End Sub
+
+    ' A customer with only the first-level channel login set up (the other two levels left empty) logs
+    ' in with it at level 1; a login with an empty user id and an empty password is refused.
+    Private Shared Sub LoginScenario()
+        Dim cust As Integer = NewCustomer(1001, "SUNIL RAO")
+        Dim logins As New bCustomerDelChnls With {.Code = cust, .ActivationDate = WorkingDate, .Level1 = "SUNIL", .Password1 = "S1234",
+            .AccessDate1 = DBNull.Value, .AccessDate2 = DBNull.Value, .AccessDate3 = DBNull.Value}
+        Assert.True(logins.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim custId As Short = CShort(cust), level As Short, br As Integer
+        Dim ok As New bDeliveryChannelRights
+        Assert.True(ok.CheckUser(EnumClass.eDeliveryChannels.DelChnlATM, custId, 0, "SUNIL", "S1234", level, br), ok.ErrorStr)
+        Assert.Equal(1S, level)
+        Assert.Equal(1001, br)
+        level = 0
+        Dim blank As New bDeliveryChannelRights
+        Assert.False(blank.CheckUser(EnumClass.eDeliveryChannels.DelChnlATM, custId, 0, "", "", level, br))
+        Assert.Equal(0S, level)
+        Assert.Equal(blank.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0471"), blank.ErrorStr)
     End Sub
 
 End Class
