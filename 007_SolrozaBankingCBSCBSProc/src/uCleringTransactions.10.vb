@@ -80,7 +80,7 @@ Partial Public Class uCleringTransactions
         Dim decAmount As Decimal
         Dim drRow As DataRow
         Dim ctr As Short
-        Dim iRcds, iLotNo, iLotSize, iStAuto, iBalRcds As Integer
+        Dim iRcds, iLotNo, iLotSize, iStAuto, iBalRcds, iCityLotSize As Integer
         Dim dClg As New dClearingTransactions
         Dim bLot As New bLotMaster
         Dim dBr As New dBranchMaster
@@ -101,6 +101,7 @@ Partial Public Class uCleringTransactions
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0300") & "|"
             Else
                 dtList = Nothing
+                iCityLotSize = iLotSize
                 vrWorkDate = FetchWorkingDate(lgBranchId)
                 If strLotDates <> "" Then
                     ' strLotDates holds one entry per date, separated by "|". Each entry is
@@ -113,6 +114,7 @@ Partial Public Class uCleringTransactions
                         iBalRcds = CInt(Val(vrLotDet(3)))
                         iStAuto = CInt(Val(vrLotDet(1)))
                         iRcds = CInt(Val(vrLotDet(2)))
+                        iLotSize = iCityLotSize
                         ' A balance smaller than the city lot size shrinks the lot to the balance.
                         ' With lot size 50 and balance 120 the lots are 50, 50 and 20.
                         If iBalRcds <= iLotSize Then
