@@ -308,10 +308,10 @@ ExitLine:
 
             ' The total is compared only when a ChkMultipleCr value is passed, whatever that value
             ' is. Items of 600 and 400 against an amount of 1000 pass; 600 and 300 fail. An empty
-            ' collection totals 0. This message replaces ErrorStr instead of appending to it.
+            ' collection totals 0. This message is appended to ErrorStr.
             If Not IsNothing((ChkMultipleCr)) Then
                 If decMyTotalAmount <> CDec((Me.Amount)) Then
-                    ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0251")
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0251")
                     Return False
                 End If
             End If
