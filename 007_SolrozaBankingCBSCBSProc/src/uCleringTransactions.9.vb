@@ -151,7 +151,7 @@ Partial Public Class uCleringTransactions
                         Exit For
                     End If
 
-                    strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0287"), .AcNo, Amount, ClgType)
+                    strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0287"), .AcNo, .Amount, ClgType)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End With
 
