@@ -169,6 +169,38 @@ Public Class ClearingJobTests
         Assert.Equal(90000D, loaded.FLAMT)
     End Sub
 
+    ' An inward clearing batch of city 1 (2 cheques, 1574) dispatched to the branches with GL entries
+    ' asked: the city's clearing head is credited with the batch and the HO account of branch 1074,
+    ' which takes the cheques, is debited its share, each by a voucher at the service branch.
+    <Fact>
+    Public Sub AnInwardBatchDispatchedWithGlEntriesPostsItsVouchers()
+        Client.Run(AddressOf DispatchScenario)
+    End Sub
+
+    Private Shared Sub DispatchScenario()
+        Setup()
+        CopyBranch(1074, "J12 DISPATCH BRANCH", "J1074")
+        Const HoHead As Double = 9999001001102
+        OpenHead(HoHead, "J12 HO ACCOUNT OF 1074")
+        Dim ho As New bBranchHOAccounts
+        If Not ho.GetRecord(1074S) Then
+            ho = New bBranchHOAccounts With {.BranchCode = 1074, .HOAccountNumber = HoHead, .CorrectedOpr = 1, .CorrectedNode = 3}
+            Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim batch As New bChequesRecdClgHouse With {.EntryBranchCode = 1001, .CityCode = 1, .ClgDate = WorkingDate, .ClgType = 1,
+            .NoOfCheques = 2, .Amount = 1574D, .OperatorID = 1, .Authorised = 1}
+        Assert.True(batch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Const Inward As String = "select acno, crdr from dailytransactions where branchcode = 1001 and amount = 1574 and particulars like 'Inward Clg Entry%' order by auto"
+        Dim before As Integer = Rows(Inward).Rows.Count
+        batch.BranchWiseDataDispatched = 1 : batch.ToGenerateGLEntries = True : batch.DispOperator = 1 : batch.DispNodeId = 3
+        batch.BranchDataListForGLEntries = "2^1574^1074^0|"
+        Assert.True(batch.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), batch.ErrorStr)
+        Dim posted As DataTable = Rows(Inward)
+        Assert.Equal(before + 2, posted.Rows.Count)
+        Assert.Equal({ClearingHead, HoHead}, {CDbl(posted.Rows(before)("acno")), CDbl(posted.Rows(before + 1)("acno"))})
+        Assert.Equal({3, 6}, {CInt(posted.Rows(before)("crdr")), CInt(posted.Rows(before + 1)("crdr"))})
+    End Sub
+
     ' A clearing debit of an inward cheque on the account, as the branch posts it.
     Friend Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
         Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1001,
