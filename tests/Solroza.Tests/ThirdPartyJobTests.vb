@@ -121,6 +121,27 @@ Public Class ThirdPartyJobTests
         End If
         Assert.Equal(1500D, coin.SellValue)
         Assert.Equal(CoinStock, coin.BalanceGlAcno)
+
+        ' The branch returns 2 coins to head office and a checker passes the return once; passing the
+        ' same return again is refused and posts nothing more.
+        Dim brCoin As New bCurrWiseBranchDtl
+        If Not brCoin.GetRecord(Br, "INR") Then
+            brCoin = New bCurrWiseBranchDtl With {.BranchCode = Br, .CurrencyCode = "INR", .ReceivedGLACNO = CoinIncome}
+            Assert.True(brCoin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim ret As New bCommemoStockReturn With {.CommemoCode = "J31C", .BranchCode = Br, .TrnDate = WorkingDate, .NoOfUnits = 2,
+            .Amount = 3000D, .OPR = 1, .EntryNode = 3, .EntryTime = Now}
+        Assert.True(ret.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim retAuto As Integer = CInt(Rows("select max(auto) from CommemoStockReturn where branchcode = " & Br).Rows(0)(0))
+        Dim returnLegs As String = "select count(*) from dailytransactions where particulars like 'Commemorative%Return To Ho%' and branchcode = " & Br
+        Dim before As Integer = CInt(Rows(returnLegs).Rows(0)(0))
+        Dim pass As New bCommemoStockReturn
+        Assert.True(pass.Pass(retAuto, Checker(), 3, 3000D, Br), pass.strError)
+        Dim legs As Integer = CInt(Rows(returnLegs).Rows(0)(0))
+        Assert.Equal(before + 2, legs)
+        Dim again As New bCommemoStockReturn
+        Assert.False(again.Pass(retAuto, Checker(), 3, 3000D, Br))
+        Assert.Equal(legs, CInt(Rows(returnLegs).Rows(0)(0)))
     End Sub
 
 End Class
