@@ -241,6 +241,23 @@ Public Class ChargesJobTests
         Assert.Equal(50D, New bCommission().GetChargesAmount(occ, 91, 2000D))
     End Sub
 
+    ' A commission pattern saved with two slabs at once keeps both slabs under its charge type.
+    <Fact>
+    Public Sub ACommissionPatternSavedWithTwoSlabsKeepsBoth()
+        Client.Run(AddressOf SlabsScenario)
+    End Sub
+
+    Private Shared Sub SlabsScenario()
+        Dim occ As EnumClass.ChargesPatternIdEnum = EnumClass.ChargesPatternIdEnum.OCC_Other
+        Dim slabs As New DataTable
+        slabs.Columns.Add("Slab", GetType(Short))
+        slabs.Rows.Add(1S)
+        slabs.Rows.Add(2S)
+        Dim c As New bCommission With {.ChargesID = CShort(occ), .PaternCode = 92, .PaternName = "J23 TWO SLABS", .ToRS = 100000D, .Base = 10D}
+        Assert.True(c.InsertUpdateRecord(CInt(occ), "J23 TWO SLABS", slabs))
+        Assert.Equal(2, New bCommission().GetList(occ, "J23 TWO SLABS").Rows.Count)
+    End Sub
+
     ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5.
     <Fact>
     Public Sub AFlatServiceTaxWithAnAddOnItemIsWorkedOut()
