@@ -41,7 +41,8 @@ Partial Public Class bCustomerDefaultValues
 			
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
-                GetRecord(0)
+                rsMain = TH.GetRecord(0)
+                rsMain.Clear()
                 r = rsMain.NewRow
                 rsMain.Rows.Add(r)
             End If
