@@ -77,4 +77,38 @@ Public Class CustomerJobTests
         Assert.Equal(noCust.GetBusinessMessage(BusinessCommon.BusinessResource.CustomerResource, "CustMsg0117"), noCust.ErrorStr)
     End Sub
 
+    ' One signature object reads a customer with a photo, then one saved without: the second
+    ' customer's photo stays empty, also after the object saves it.
+    <Fact>
+    Public Sub ASignatureObjectReusedForACustomerWithoutPhotoCarriesNoEarlierPhoto()
+        Client.Run(AddressOf ReusedSignatureScenario)
+    End Sub
+
+    Private Shared Sub ReusedSignatureScenario()
+        Dim image As Byte() = New Byte(999) {}
+        For i As Integer = 0 To image.Length - 1 : image(i) = CByte(i Mod 251) : Next
+        Dim nos As New List(Of Integer)
+        For Each photo As Byte() In {image, Nothing}
+            Dim no As Integer = New Solroza.Banking.CBS.CBSData.dCustomer().GetNextCustomerNo()
+            Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual, .CustomerType = 1S,
+                .BranchCode = 1001, .TITLE = "MS", .Name = "LATA DESAI", .OpenDate = #12/14/2026#, .OperatorID = 1}
+            Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim sign As New bCustomerSignatures
+            Assert.True(sign.IsValid(no))
+            sign.CustNo = no : sign.Sign = image : sign.Photo = photo : sign.Operator_Renamed = 1
+            Assert.True(sign.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            nos.Add(no)
+        Next
+
+        Dim reused As New bCustomerSignatures
+        Assert.True(reused.GetRecord(nos(0)))
+        Assert.Equal(image, reused.Photo)
+        Assert.True(reused.GetRecord(nos(1)))
+        Assert.Null(reused.Photo)
+        Assert.True(reused.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim back As New bCustomerSignatures
+        Assert.True(back.GetRecord(nos(1)))
+        Assert.Null(back.Photo)
+    End Sub
+
 End Class
