@@ -67,6 +67,46 @@ Public Class SharesJobTests
         Assert.False(line.FlashShareCapitalShortMsg(Pattern, 80000D, value, diff))
     End Sub
 
+    ' A loan with two passed limits, each holding shares of its own script: the branch's drawing-power
+    ' run (bCustoemerSharesDetails.UpdateDPToPartyAc) writes each limit's own stock value and drawing
+    ' power (value less the limit's 20 % margin) to that limit, and reports success.
+    <Fact>
+    Public Sub TheSharesDrawingPowerIsWrittenToEachLimitOfALoan()
+        Client.Run(AddressOf DrawingPowerScenario)
+    End Sub
+
+    Private Shared Sub DrawingPowerScenario()
+        Dim loan As Double = OpenAccount("MEERA JOSHI", 50, 1001)
+        ' Limit 1: 100 shares of J32C at 40 (4000); limit 2: 10 shares of J32D at 300 (3000).
+        For Each s As Object() In {New Object() {1S, "J32C", 40D, 100}, New Object() {2S, "J32D", 300D, 10}}
+            Dim script As New bShareScriptMaster
+            If Not script.GetRecordByScriptCode(CStr(s(1))) Then
+                script = New bShareScriptMaster With {.ScriptCode = CStr(s(1)), .CompanyName = "J32 SCRIPT " & CStr(s(1)),
+                    .LastPrice = CDec(s(2)), .LastPriceDate = WorkingDate, .Operator_Renamed = 1}
+                Assert.True(script.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+            Dim lim As New bLimitAccount With {.Acno = loan, .BranchCode = 1001, .LimitNumber = CShort(s(0)), .Amount = 100000D,
+                .MarginPercentage = 20D, .SanctionDate = WorkingDate, .EffectiveDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
+                .Operator_Renamed = 1, .Authorised = 0}
+            Assert.True(lim.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim limit As New bLimit With {.BranchCode = 1001, .Acno = loan, .Amount = 100000D, .MarginPercentage = 20, .AgainstSecurityLine = 1,
+                .SanctionDate = WorkingDate, .EffectiveDate = WorkingDate.ToString("yyyy-MM-dd"), .RenewalDate = WorkingDate.AddYears(1).ToString("yyyy-MM-dd"),
+                .DocEffectiveDate = WorkingDate, .DocRenewalDate = WorkingDate.AddYears(1), .DocumentDate = WorkingDate, .DPEffectiveDate = WorkingDate,
+                .Operator_Renamed = 1, .NodeID = 3}
+            Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+            Assert.Equal(CShort(s(0)), limit.LimitNumber)
+            Dim sh As New bCustoemerSharesDetails With {.Acno = loan, .LimitNo = CShort(s(0)), .ScriptCode = CStr(s(1)),
+                .BranchCode = 1001, .TotalShares = CInt(s(3)), .Operator_Renamed = 1, .EntryNode = 3}
+            Assert.True(sh.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+
+        Assert.True(New bCustoemerSharesDetails().UpdateDPToPartyAc(1001, WorkingDate))
+        For Each s As Decimal() In {New Decimal() {1D, 4000D, 3200D}, New Decimal() {2D, 3000D, 2400D}}
+            Dim back As DataTable = New dLimit().GetRecord(loan, CShort(s(0)))
+            Assert.Equal({s(1), s(2)}, {CDec(back.Rows(0)("StockValue")), CDec(back.Rows(0)("DrawingPower"))})
+        Next
+    End Sub
+
     ' A slab of the pattern, entered once.
     Private Shared Sub Slab(ByVal from As Decimal, ByVal upto As Decimal, ByVal minimum As Decimal, ByVal pct As Decimal, ByVal direct As Decimal)
         If New bShareCapitalShortFall().GetRecord(Pattern, from, upto) Then Return
