@@ -6,7 +6,8 @@ Imports Solroza.Banking.CBS.Enums
 ' starting data (branch 1001 working on 14-Dec-2026, FD account type 20): an interest rate pattern with its
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
-' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed;
+' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed, and a
+' branch's share of it;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
 ' and the older one's premature closure values.
 Public Class DepositJobTests
@@ -171,6 +172,14 @@ Public Class DepositJobTests
         Assert.True(New bFDStock().PassReject(stock.Auto_Renamed, Checker(), EnumClass.TransactionPassRejectEnum.Pass))
         Assert.True(New bFDStock().CheckFDSTock(True, 1001, "J16", start + 50))
         Assert.False(New bFDStock().CheckFDSTock(True, 1001, "J16", start + 100))
+        ' A branch's share of the series: one within it goes in; one running past the series' end is
+        ' refused with the highest end allowed, and nothing of it is saved.
+        Dim share As New bFDBranchStock With {.BranchCode = Br, .SchemeCode = 20, .Series = "J16", .StartingNo = start, .EndingNo = start + 49, .DispatchOpr = 1}
+        Assert.True(share.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), share.ErrorStr)
+        Dim beyond As New bFDBranchStock With {.BranchCode = Br, .SchemeCode = 20, .Series = "J16", .StartingNo = start + 50, .EndingNo = start + 199, .DispatchOpr = 1}
+        Assert.False(beyond.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0466"), start + 99) & "|", beyond.ErrorStr)
+        Assert.Equal(0, New dFDBranchStock().GetRecord(0, "select * from fdbranchstock where series='J16' and endingno=" & (start + 199)).Rows.Count)
     End Sub
 
     <Fact>
