@@ -23,7 +23,7 @@ Partial Public Class bDailyTransactions
         Try
             Dim objTrnloandtl As New bTrnLoanDetails
             MySplTrnObj = New bTrnSpl
-            blnReturn = True
+            blnReturn = False
             ' If the original instalment record is not found, nothing is posted and nothing is
             ' marked.
             If objTrnloandtl.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) Then
@@ -69,6 +69,7 @@ Partial Public Class bDailyTransactions
                 Else
                     blnReturn = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0385"))
+                    Exit Try
                 End If
 
                 With MySplTrnObj
