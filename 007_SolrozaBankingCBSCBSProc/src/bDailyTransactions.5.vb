@@ -296,7 +296,7 @@ CheckAnnualBalance:
                             Dim dailyTransactionsObj As New dDailytransactions()
                             Dim availableCash As Double = dailyTransactionsObj.GetAvailableCash(mvarTrnDate, mvarBranchCode, mvarCurrencyCode)
                             If mvarAmount > availableCash Then
-                                ErrorStr = ErrorStr & "Transaction amount more than Cash On Hand. Authorisation not possible"
+                                ErrorStr = ErrorStr & "Transaction amount more than Cash On Hand. Authorisation not possible" & "|"
                                 IsValid = False
                                 dailyTransactionsObj = Nothing
                                 GoTo ValidationEnd
@@ -312,7 +312,7 @@ CheckAnnualBalance:
             If UtilityDetailsObj.Charges > 0 AndAlso _BankNature = BankNatureEnum.GBank Then 'CHARGES PL AC NO VALIDATION
                 bUtility = New bUtilityMaster
                 If bUtility.GetChargesPLAcNo(AcNo) = 0 Then
-                    ErrorStr = ErrorStr & " Charges PL Account is not set"
+                    ErrorStr = ErrorStr & " Charges PL Account is not set" & "|"
                     IsValid = False
                     bUtility = Nothing
                     GoTo ValidationEnd
