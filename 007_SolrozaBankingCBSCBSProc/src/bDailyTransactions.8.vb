@@ -337,7 +337,7 @@ Partial Public Class bDailyTransactions
 							WarningMessages = WarningMessages & " Total No. of Debit Transactions Exceeds."
 							If ChkVal >= myAccount.AccountType.NoOfWithPerMonth Then
 								If myAccount.AccountType.BankingMethod = 1 Then
-									ErrorStr = ErrorStr & "Total No. of Debit Transactions Exceeds."
+									ErrorStr = ErrorStr & "Total No. of Debit Transactions Exceeds." & "|"
 									TodaysDebitRecord = Nothing
 									Return False
 								ElseIf ChkVal >= myAccount.AccountType.NoOfWithPerMonth Then 
@@ -345,7 +345,7 @@ Partial Public Class bDailyTransactions
 									' A blank or non-numeric value gives 0 here, so the debit is
 									' then allowed with only the warning.
 									If Val(CStr(myAccount.AccountType.AcOpenWithoutKYC) & "") > 0 Then
-										ErrorStr = ErrorStr & "Total No. of Debit Transactions Exceeds."
+										ErrorStr = ErrorStr & "Total No. of Debit Transactions Exceeds." & "|"
 										TodaysDebitRecord = Nothing
 										Return False
 									End If
