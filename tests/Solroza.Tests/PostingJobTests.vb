@@ -9,6 +9,7 @@ Public Class PostingJobTests
 
     Private Const DrHead As Double = 9999001000701
     Private Const CrHead As Double = 9999001000702
+    Private Const NewHead As Double = 9999001000703
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
 
     <Fact>
@@ -129,6 +130,50 @@ Public Class PostingJobTests
 
 
 
+
+    <Fact>
+    Public Sub APassedCreditWithAChequeDateIsMovedToAnotherHeadByACorrection()
+        Client.Run(AddressOf CorrectionScenario)
+    End Sub
+
+    ' Dr DrHead / Cr CrHead of 60 with a cheque date, passed; the credit is then moved to a third head
+    ' by the back-dated correction: a debit on CrHead and a credit on the third head, on one scroll.
+    Private Shared Sub CorrectionScenario()
+        CreatePostingProcedures()
+        OpenHead(DrHead, "J07 TRANSFER DEBITS")
+        OpenHead(CrHead, "J07 TRANSFER CREDITS")
+        OpenHead(NewHead, "J07 CORRECTIONS")
+        SetPassingLimit(9, 100000D)
+        Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, 60D, "J07 TRANSFER")
+        dr.ChequeDate = WorkingDate
+        Assert.True(dr.IsValid(), dr.ErrorStr)
+        Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
+        Dim cr As bDailyTransactions = Voucher(1001, CrHead, EnumClass.TransactionNatureEnum.Credit, 60D, "J07 TRANSFER")
+        cr.ScrollID = dr.ScrollID
+        cr.TDBatchNumber = dr.TDBatchNumber
+        cr.ChequeDate = WorkingDate
+        Assert.True(cr.IsValid(), cr.ErrorStr)
+        Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
+        Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+        Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
+        Dim corr As New bDailyTransactions
+        Dim autos As String = ""
+        Assert.True(corr.MakeBackDatedCorrectionEntries(CrHead, cr.TrnAuto, 1001, WorkingDate, NewHead, WorkingDate, "J07 CORRECTION ", 1001, 1, 3, autos), corr.ErrorStr)
+        Dim legs As DataTable = Rows("select auto, acno, crdr, amount, scrollid from dailytransactions where particulars like 'J07 CORRECTION TrnNo:" & cr.TrnAuto & " %' order by auto")
+        Assert.Equal(2, legs.Rows.Count)
+        Assert.Equal(CrHead, CDbl(legs.Rows(0)("acno")))
+        Assert.Equal(CInt(EnumClass.TransactionNatureEnum.TransferDebit), CInt(legs.Rows(0)("crdr")))
+        Assert.Equal(NewHead, CDbl(legs.Rows(1)("acno")))
+        Assert.Equal(CInt(EnumClass.TransactionNatureEnum.TransferCredit), CInt(legs.Rows(1)("crdr")))
+        Assert.Equal(60D, CDec(legs.Rows(0)("amount")))
+        Assert.Equal(60D, CDec(legs.Rows(1)("amount")))
+        Assert.Equal(CInt(legs.Rows(0)("scrollid")), CInt(legs.Rows(1)("scrollid")))
+        ' The correction is rejected again, so no other test meets it waiting.
+        For Each leg As DataRow In legs.Rows
+            Dim rejecter As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(rejecter.RejectTrn(1001, CInt(leg("auto")), EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
+        Next
+    End Sub
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
