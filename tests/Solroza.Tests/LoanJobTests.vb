@@ -154,6 +154,20 @@ Public Class LoanJobTests
         Assert.NotNull(New bLoanRatePatternFixedFloat().GetList())
     End Sub
 
+    ' A reversal asked for an instalment record that is not on file for the date posts nothing and is
+    ' not reported done.
+    <Fact>
+    Public Sub AReversalOfAnInstalmentNotOnFileIsNotReportedDone()
+        Client.Run(AddressOf MissingInstalmentReversalScenario)
+    End Sub
+
+    Private Shared Sub MissingInstalmentReversalScenario()
+        Dim rev As New bDailyTransactions
+        Dim before As Integer = Rows("select auto from dailytransactions where acno in (1001050000001, 1001010000001)").Rows.Count
+        Assert.False(rev.MarkLoanInstallmentReversal(1001, 1001050000001, 1001010000001, 999999, WorkingDate, 500D, 1, 3))
+        Assert.Equal(before, Rows("select auto from dailytransactions where acno in (1001050000001, 1001010000001)").Rows.Count)
+    End Sub
+
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the
     ' account's parts initialised first, as the code's own callers pass one.
     Friend Shared Sub PassAccount(ByVal acno As Double)
