@@ -69,7 +69,7 @@ Partial Public Class bDailyTransactions
             Else
                 '---added 090103
                 If mvarCurrencyCode = "" Then
-                    gTerminalCurrency(mvarEntryNode)
+                    mvarCurrencyCode = gTerminalCurrency(mvarEntryNode)
                 End If
                 '---end 090103
                 Select Case mvarCurrencyCode
@@ -96,7 +96,7 @@ Partial Public Class bDailyTransactions
                 If cPCPSBills.GetRecord(CPCSTrn.CPCSAuto) Then
                     tmpAmt = cPCPSBills.PurchaseAmount
                 Else
-                    ErrorStr += " CPCS bills not found"
+                    ErrorStr += " CPCS bills not found|"
                     IsValidForBalanceShortCharges = False
                     Exit Function
                 End If
