@@ -524,7 +524,7 @@ Partial Public Class uDailyTransactions
                 End If
 
                 'If OB bank DD details are entered while authorising, it changes to insertmode coz ob cheque detail record is not present in chequedetail table. so it is necessary to call updatechequeentry func in insert mode.
-                If Not IsDBNull(IsChqOfConstituentBank) And CInt(IsDBNull(IsChqOfConstituentBank)) = 1 Then
+                If Not IsDBNull(IsChqOfConstituentBank) AndAlso CInt(IsChqOfConstituentBank) = 1 Then
                     If UpdateMode = DataUpdateEnum.Insert Then UpdateTrnSplForConstBankDDChq() 'finds whether the OB DD details filled in in insertmode and that is auth from daily voucher. If cheques found, it again calls uupdatechequedetail function.
                 End If
             End If 'DEBIT
