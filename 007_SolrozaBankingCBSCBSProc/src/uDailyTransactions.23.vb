@@ -230,8 +230,8 @@ Partial Public Class uDailyTransactions
     ''' <summary>
     ''' Posts two vouchers for the same amount: a debit on the original account, then a loan
     ''' repayment receipt on the new account. Each is followed by a special transaction row. Returns
-    ''' True with nothing posted when the original loan detail row is not found, and False on any
-    ''' exception.
+    ''' False with nothing posted when the original loan detail row is not found or the first voucher
+    ''' fails, and False on any exception.
     ''' </summary>
     Public Function MarkLoanInstallmentReversal(ByVal lgBranchId As Integer, ByVal dblOrgAcno As Double, ByVal dblNewAcno As Double, _
                                                 ByVal lgOrgRecNo As Integer, ByVal vrOrgTrnDate As Object, ByVal crTrnAmt As Decimal, ByVal lgOpr As Integer, ByVal lgEntryNode As Integer) As Boolean
@@ -246,9 +246,8 @@ Partial Public Class uDailyTransactions
             MyTrnLoanObj = New bTrnLoanDetails
             MySplTrnObj = New bTrnSpl
 
-            MarkLoanInstallmentReversal = True
-
             If MyTrnLoanObj.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True Then
+                MarkLoanInstallmentReversal = True
 
                 AcNo = dblOrgAcno
                 BranchCode = lgBranchId
@@ -274,6 +273,7 @@ Partial Public Class uDailyTransactions
                 Else
                     MarkLoanInstallmentReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0385")) 'Account Closing Outward Trn failed
+                    Exit Try
                 End If
                 'Terminating call for Special Transaction
                 With MySplTrnObj
