@@ -145,8 +145,13 @@ Partial Public Class bChargeCalcARS
                            lSlabFound = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                        End If
                        If lSlabFound = -1 Then
-                           Return FChGForMthsBelowMinBalForSingleVch
+                           lFromDt = lFromDt.AddMonths(1)
+                           lFromDt = New DateTime(lFromDt.Year, lFromDt.Month, 1)
+                           lToDt = New DateTime(lFromDt.Year, lFromDt.Month, System.DateTime.DaysInMonth(lFromDt.Year, lFromDt.Month))
+                           If lToDt > pEndDt Then lToDt = pEndDt
+                           Continue Do
                        End If
+                       lChg = 0
                        lRs = pRsSlab.Rows(lSlabFound - 1)
                        If Not IsDBNull(lRs.Item("Flat")) AndAlso lRs.Item("Flat") > 0 Then
                            lChg = lRs.Item("Flat")
