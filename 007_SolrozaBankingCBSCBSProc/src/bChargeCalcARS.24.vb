@@ -26,6 +26,7 @@ Partial Public Class bChargeCalcARS
         Dim mCalcAmt As Double ' Amount On Which Charges Are Calculated
         Dim mAmt As Double ' Withdrawal Amount
         Dim mSlab As Short
+        Dim mFixedAdded As Decimal ' Fixed Amount Included In The Charge
         Try
             mAmt = CDbl(pAmt)
             'Find The Withdrawal Amt falls in which Slab
@@ -83,6 +84,7 @@ Partial Public Class bChargeCalcARS
                         ' Fixed is added before the limits are checked, so the limits bound
                         ' the total charge.
                         FChGForAllWithdrawEntry = FChGForAllWithdrawEntry + pRsSlab.Rows(0)("Fixed")
+                        mFixedAdded = pRsSlab.Rows(0)("Fixed")
                         'Validate Minimum And Maximum Charges
                         If FChGForAllWithdrawEntry < pRsSlab.Rows(0)("Minimum") Then
                             If pRsSlab.Rows(0)("Minimum") > 0 Then FChGForAllWithdrawEntry = pRsSlab.Rows(0)("Minimum")
@@ -113,8 +115,8 @@ Partial Public Class bChargeCalcARS
                     dr("SlabTo") = pRsSlab.Rows(0)("SlabTo")
                     dr("FlatCharge") = pRsSlab.Rows(0)("Flat")
                     dr("Fixed") = pRsSlab.Rows(0)("Fixed")
-                    ' This is the charge after the limits, less Fixed.
-                    dr("CalculatedCharges") = FChGForAllWithdrawEntry - pRsSlab.Rows(0)("Fixed")
+                    ' This is the charge after the limits, less any Fixed added to it.
+                    dr("CalculatedCharges") = FChGForAllWithdrawEntry - mFixedAdded
                     dr("MinCharges") = pRsSlab.Rows(0)("Minimum")
                     dr("MaxCharges") = pRsSlab.Rows(0)("Maximum")
                     dr("FinalApplChg") = FChGForAllWithdrawEntry
