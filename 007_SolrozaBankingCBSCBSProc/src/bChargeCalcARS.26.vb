@@ -27,7 +27,11 @@ Partial Public Class bChargeCalcARS
                 ' The block count is rounded up before it is assigned to the Long, so a part block
                 ' counts as a whole one. Example: amount 10000, BlockNo 1000 and Free 2 give 10 - 2
                 ' = 8 units.
-                lNoOfUnits = Ceil(pAmount / rsSlabRow.Item("BlockNo"), 1)
+                If rsSlabRow.Item("BlockNo") > 0 Then
+                    lNoOfUnits = Ceil(pAmount / rsSlabRow.Item("BlockNo"), 1)
+                Else
+                    lNoOfUnits = pAmount
+                End If
                 If lNoOfUnits > 0 Then
                     lNoOfUnits = lNoOfUnits - IIf(IsDBNull(rsSlabRow.Item("Free")), 0, rsSlabRow.Item("Free"))
                 End If
@@ -105,7 +109,7 @@ Partial Public Class bChargeCalcARS
                     End If
                     ' Example: 12 operations, no blocks, Free 2 and PerUnitCharge 15 give 10 * 15
                     ' = 150. A block or percentage charge computed below replaces this amount.
-                    If rsSlabRow.Item("PerUnitCharge") > 0 Then
+                    If Not IsDBNull(rsSlabRow.Item("PerUnitCharge")) AndAlso rsSlabRow.Item("PerUnitCharge") > 0 Then
                         lChargeAmt = lOperationsInYear * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
                     End If
                     If lNoOfUnits > 0 Then
