@@ -133,29 +133,29 @@ Partial Public Class bChargeCalcARS
 								' The charge group chooses which account column holds the
 								' sub-pattern. Groups not listed here keep the default "001".
 								If ChgRow("GroupCode") = 1 Then
-									vcStrMstSubPat = AcRow("ClosingCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("ClosingCharges")), 0, AcRow("ClosingCharges"))
 								ElseIf ChgRow("GroupCode") = 2 Then 
-									vcStrMstSubPat = AcRow("StopPaymentCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("StopPaymentCharges")), 0, AcRow("StopPaymentCharges"))
 								ElseIf ChgRow("GroupCode") = 3 Then 
-									vcStrMstSubPat = AcRow("DDIssueCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("DDIssueCharges")), 0, AcRow("DDIssueCharges"))
 								ElseIf ChgRow("GroupCode") = 4 Then 
-									vcStrMstSubPat = AcRow("OCCCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("OCCCharges")), 0, AcRow("OCCCharges"))
 								ElseIf ChgRow("GroupCode") = 5 Then 
-									vcStrMstSubPat = AcRow("ClgReturnCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("ClgReturnCharges")), 0, AcRow("ClgReturnCharges"))
 								ElseIf ChgRow("GroupCode") = 6 Then 
-									vcStrMstSubPat = AcRow("ChequeBookIssueCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("ChequeBookIssueCharges")), 0, AcRow("ChequeBookIssueCharges"))
 								ElseIf ChgRow("GroupCode") = 7 Then 
-									vcStrMstSubPat = AcRow("StatementCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("StatementCharges")), 0, AcRow("StatementCharges"))
 								ElseIf ChgRow("GroupCode") = 8 Then 
-									vcStrMstSubPat = AcRow("BCIssueCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("BCIssueCharges")), 0, AcRow("BCIssueCharges"))
 								ElseIf ChgRow("GroupCode") = 9 Then 
-									vcStrMstSubPat = AcRow("OBCCharges")
+									vcStrMstSubPat = IIf(IsDBNull(AcRow("OBCCharges")), 0, AcRow("OBCCharges"))
 								ElseIf ChgRow("GroupCode") = 10 Then 
 									vcStrMstSubPat = IIf(IsDBNull(AcRow("FolioCharges")), 0, AcRow("FolioCharges"))
 								End If
 								
-								' A null or "0" sub-pattern falls back to "001". Group 10 maps a
-								' null folio value to 0 first, so it also ends up as "001".
+								' A null or "0" sub-pattern falls back to "001". A null column value
+								' is mapped to 0 first, so it also ends up as "001".
 								If IsDBNull(vcStrMstSubPat) Or vcStrMstSubPat = "0" Then
 									vcStrMstSubPat = vcDefMstSubPatNo
 								End If
@@ -467,6 +467,7 @@ NxtBranchRow:
 						mMinBal = rsChgCalcType.Rows(0)("minimumbalance")
 					End If
 				End If
+				GetNoOfDaysBelowMinAmt = CShort(mChareCalc.GetNoOfDaysBelowMinAmt(pAcNo, mMinBal, pStartDate, pEndDate, False, False))
 				Exit Function
 			End If
 			
