@@ -288,14 +288,17 @@ Partial Public Class bChargeCalcARS
                     ElseIf UpToBalance = 1 Then
                         ' The debit is capped at the balance less the amount to be kept. For
                         ' example, a balance of 500, keeping 100, against a charge of 450 debits
-                        ' 400 and leaves 50 pending.
+                        ' 400 and leaves 50 pending. With nothing above the amount to be kept, the
+                        ' whole charge goes to pending.
                         vAvlBal = GetAccountBalance(drOut("AcNo"))
                         vAvlBal = vAvlBal - mvarUpToBalanceAmt
                         vOrgCharge = drOut("FinalApplChg")
-                        If vOrgCharge > vAvlBal Then
+                        If vOrgCharge > vAvlBal AndAlso vAvlBal > 0 Then
                             drOut("FinalApplChg") = vAvlBal
                         End If
-                        If sSaveDailyTrn(drOut("FinalApplChg"), 6, vNarration, drOut("Acno"), 15, vBrCode, blnPending, vSetNo, vScrollNo, vTrnNo, vStaxDesc, vStaxAmt) Then
+                        If vAvlBal <= 0 Then
+                            AddRecToPendingCharges(vBrCode, drOut)
+                        ElseIf sSaveDailyTrn(drOut("FinalApplChg"), 6, vNarration, drOut("Acno"), 15, vBrCode, blnPending, vSetNo, vScrollNo, vTrnNo, vStaxDesc, vStaxAmt) Then
                             ' The leakage record keeps both the original charge and the amount
                             ' actually debited.
                             AddRecToIncomeLekage(1, vBrCode, ApplyDate, vTrnNo, Val(drOut("AcNo") & ""), Val(drOut("PLAcNo") & ""), EnumClass.TransactionNatureEnum.TransferDebit, vNarration, drOut("ChargesNo"), drOut("PatternNo"), drOut("SubPatternNo"), vOrgCharge, drOut("FinalApplChg"), vOrgCharge, 0)
