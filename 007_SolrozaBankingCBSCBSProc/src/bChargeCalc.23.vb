@@ -168,11 +168,9 @@ NoRec:
                         mNarr = "Turnover Charges Dr. To A/c " & pAcNo
                     End If
 
-                    ' The result of this second save is not checked. The function reports True
-                    ' once the first entry is saved.
-                    sSaveDailyTrn(pCharges, TransactionNatureEnum.Debit, mNarr, pPLAcNo, 15, AccNo, ErrFlag, ZTRNCT, RecPos, 0, "")
-
-                    ApplyChargesForTurnover = True
+                    ' The result of this second save is returned, so True means both entries
+                    ' were saved.
+                    ApplyChargesForTurnover = sSaveDailyTrn(pCharges, TransactionNatureEnum.Debit, mNarr, pPLAcNo, 15, AccNo, ErrFlag, ZTRNCT, RecPos, 0, "")
                 Else
                     ApplyChargesForTurnover = False
                     If ErrFlag = True Then Exit Function
@@ -364,19 +362,22 @@ NoRec:
                 With rsFinalOutPut
                     Dim mRec As Integer
                     mRec = .Rows.Count - 1
-                    ' These detail columns come from the first slab row, not from the matched
-                    ' slab.
-                    .Rows(mRec)("EffFrom") = pRsSlab.Rows(0).Item("EffFrom")
-                    .Rows(mRec)("EffTo") = pRsSlab.Rows(0).Item("EffTo")
-                    .Rows(mRec)("SlabFrom") = pRsSlab.Rows(0).Item("SlabFrom")
-                    .Rows(mRec)("SlabTo") = pRsSlab.Rows(0).Item("SlabTo")
-                    .Rows(mRec)("FlatCharge") = pRsSlab.Rows(0).Item("Flat")
-                    .Rows(mRec)("Fixed") = pRsSlab.Rows(0).Item("Fixed")
-                    ' Fixed is excluded here. For example, a final charge of 150 with Fixed 10
-                    ' shows 140.
-                    .Rows(mRec)("CalculatedCharges") = IntChg - pRsSlab.Rows(0).Item("Fixed")
-                    .Rows(mRec)("MinCharges") = pRsSlab.Rows(0).Item("Minimum")
-                    .Rows(mRec)("MaxCharges") = pRsSlab.Rows(0).Item("Maximum")
+                    ' These detail columns come from the matched slab.
+                    If mvarSlab <> -1 Then
+                        .Rows(mRec)("EffFrom") = pRsSlab.Rows(mvarSlab - 1).Item("EffFrom")
+                        .Rows(mRec)("EffTo") = pRsSlab.Rows(mvarSlab - 1).Item("EffTo")
+                        .Rows(mRec)("SlabFrom") = pRsSlab.Rows(mvarSlab - 1).Item("SlabFrom")
+                        .Rows(mRec)("SlabTo") = pRsSlab.Rows(mvarSlab - 1).Item("SlabTo")
+                        .Rows(mRec)("FlatCharge") = pRsSlab.Rows(mvarSlab - 1).Item("Flat")
+                        .Rows(mRec)("Fixed") = pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
+                        ' Fixed is excluded here. For example, a final charge of 150 with Fixed 10
+                        ' shows 140.
+                        .Rows(mRec)("CalculatedCharges") = IntChg - pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
+                        .Rows(mRec)("MinCharges") = pRsSlab.Rows(mvarSlab - 1).Item("Minimum")
+                        .Rows(mRec)("MaxCharges") = pRsSlab.Rows(mvarSlab - 1).Item("Maximum")
+                    Else
+                        .Rows(mRec)("CalculatedCharges") = IntChg
+                    End If
                     .Rows(mRec)("FinalApplChg") = IntChg
                 End With
             End If
