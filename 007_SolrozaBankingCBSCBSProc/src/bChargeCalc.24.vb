@@ -148,11 +148,15 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     Else
                         mSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                     End If
-                    ' Exit Try skips the remaining months and the report step.
+                    ' A month with no matching slab adds nothing; the next month follows.
                     If mSlabNo = -1 Then
-                        mTmpChg = mChg
-                        Exit Try
+                        mLoopSDt = mLoopSDt.AddMonths(1)
+                        mLoopSDt = New Date(mLoopSDt.Year, mLoopSDt.Month, 1)
+                        mLoopEDt = New Date(mLoopSDt.Year, mLoopSDt.Month, Date.DaysInMonth(mLoopSDt.Year, mLoopSDt.Month))
+                        If mLoopEDt > CDate(pEndDt) Then mLoopEDt = pEndDt
+                        Continue Do
                     End If
+                    mTmpChg = 0
                     lSlabRow = pRsSlab.Rows(mSlabNo - 1)
                     If Not IsDBNull(lSlabRow.Item("Flat")) AndAlso lSlabRow.Item("Flat") > 0 Then
                         mTmpChg = lSlabRow.Item("Flat")
