@@ -12,6 +12,7 @@ Partial Public Class bChargeCalc
      Integer = Nothing) As Decimal
         Dim dCalc As dChargeCalc = New dChargeCalc 'dal object
         Dim ChargeAmt As Decimal
+        Dim FixedAdded As Decimal ' Fixed amount included in the charge
 
         Try
             Dim ChargeableAmt As Double, loanBalAmt As Double, RowIndex As Short
@@ -70,6 +71,7 @@ Partial Public Class bChargeCalc
                             ' Fixed is added before the limits, so the limits bound the total. A
                             ' limit of 0 or less means no limit on that side.
                             ChargeAmt = ChargeAmt + pRsSlab.Rows(0).Item("Fixed")
+                            FixedAdded = pRsSlab.Rows(0).Item("Fixed")
                             If ChargeAmt < pRsSlab.Rows(0).Item("Minimum") Then
                                 If pRsSlab.Rows(0).Item("Minimum") > 0 Then ChargeAmt = pRsSlab.Rows(0).Item("Minimum")
                             ElseIf ChargeAmt > pRsSlab.Rows(0).Item("Maximum") Then
@@ -99,9 +101,9 @@ Partial Public Class bChargeCalc
                     NewRowsFinOutPutApplied("SlabTo") = pRsSlab.Rows(0).Item("SlabTo")
                     NewRowsFinOutPutApplied("FlatCharge") = pRsSlab.Rows(0).Item("Flat")
                     NewRowsFinOutPutApplied("Fixed") = pRsSlab.Rows(0).Item("Fixed")
-                    ' This stores the final amount minus Fixed, so it reflects any Minimum or
-                    ' Maximum limit applied.
-                    NewRowsFinOutPutApplied("CalculatedCharges") = ChargeAmt - pRsSlab.Rows(0).Item("Fixed")
+                    ' This stores the final amount minus any Fixed added to it, so it reflects
+                    ' any Minimum or Maximum limit applied.
+                    NewRowsFinOutPutApplied("CalculatedCharges") = ChargeAmt - FixedAdded
                     NewRowsFinOutPutApplied("MinCharges") = pRsSlab.Rows(0).Item("Minimum")
                     NewRowsFinOutPutApplied("MaxCharges") = pRsSlab.Rows(0).Item("Maximum")
                     NewRowsFinOutPutApplied("FinalApplChg") = ChargeAmt
