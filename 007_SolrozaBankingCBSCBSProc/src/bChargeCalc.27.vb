@@ -31,7 +31,11 @@ Partial Public Class bChargeCalc
             Else
                 ' The quotient is rounded up before it is assigned to the Long, so a part block
                 ' counts as a whole block.
-                mNoOfBlocks = Ceil(mTotalAmount / rsSlab.Item("BlockNo"), 1)
+                If rsSlab.Item("BlockNo") > 0 Then
+                    mNoOfBlocks = Ceil(mTotalAmount / rsSlab.Item("BlockNo"), 1)
+                Else
+                    mNoOfBlocks = mTotalAmount
+                End If
                 ' Free blocks are deducted only when there is at least one block, so a zero count
                 ' is never made negative here.
                 If mNoOfBlocks > 0 Then
@@ -114,7 +118,7 @@ Partial Public Class bChargeCalc
                     End If
                     ' With a block size, mTotalAmount is still the gross count here, so the
                     ' per-unit charge ignores Free.
-                    If rsSlab.Item("PerUnitCharge") > 0 Then
+                    If Not IsDBNull(rsSlab.Item("PerUnitCharge")) AndAlso rsSlab.Item("PerUnitCharge") > 0 Then
                         mTotalCharges = mTotalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
                     End If
                     ' When the unit count is positive and a Percentage or block rate is set, that
