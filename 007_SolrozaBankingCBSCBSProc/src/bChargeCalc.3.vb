@@ -57,7 +57,7 @@ Partial Public Class bChargeCalc
                 ' A null PatternNo is treated as pattern "0".
                 Dim pPatNo As String = IIf(IsDBNull(rsAcBrCharge.Rows(0)("PatternNo")), "0", rsAcBrCharge.Rows(0)("PatternNo"))
                 ' An empty or "0" sub pattern falls back to vcDefMstSubPatNo.
-                If IsDBNull(pSubPatNo) Or Trim(pSubPatNo) = "" Or pSubPatNo = "0" Then
+                If IsDBNull(pSubPatNo) OrElse Trim(pSubPatNo) = "" OrElse pSubPatNo = "0" Then
                     pSubPatNo = vcDefMstSubPatNo
                 Else
                     ' This loop runs 3 - Len times, left-padding with zeros to three characters.
