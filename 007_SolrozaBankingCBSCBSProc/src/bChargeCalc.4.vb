@@ -95,28 +95,28 @@ Partial Public Class bChargeCalc
                                 ' master column; groups outside 1 to 10 keep the default.
                                 mSubPatNo = vcDefMstSubPatNo
                                 If drChgDetails("GroupCode") = 1 Then
-                                    mSubPatNo = drAcMast("ClosingCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("ClosingCharges")), 0, drAcMast("ClosingCharges"))
                                 ElseIf drChgDetails("GroupCode") = 2 Then
-                                    mSubPatNo = drAcMast("StopPaymentCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("StopPaymentCharges")), 0, drAcMast("StopPaymentCharges"))
                                 ElseIf drChgDetails("GroupCode") = 3 Then
-                                    mSubPatNo = drAcMast("DDIssueCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("DDIssueCharges")), 0, drAcMast("DDIssueCharges"))
                                 ElseIf drChgDetails("GroupCode") = 4 Then
-                                    mSubPatNo = drAcMast("OCCCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("OCCCharges")), 0, drAcMast("OCCCharges"))
                                 ElseIf drChgDetails("GroupCode") = 5 Then
-                                    mSubPatNo = drAcMast("ClgReturnCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("ClgReturnCharges")), 0, drAcMast("ClgReturnCharges"))
                                 ElseIf drChgDetails("GroupCode") = 6 Then
-                                    mSubPatNo = drAcMast("ChequeBookIssueCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("ChequeBookIssueCharges")), 0, drAcMast("ChequeBookIssueCharges"))
                                 ElseIf drChgDetails("GroupCode") = 7 Then
-                                    mSubPatNo = drAcMast("StatementCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("StatementCharges")), 0, drAcMast("StatementCharges"))
                                 ElseIf drChgDetails("GroupCode") = 8 Then
-                                    mSubPatNo = drAcMast("BCIssueCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("BCIssueCharges")), 0, drAcMast("BCIssueCharges"))
                                 ElseIf drChgDetails("GroupCode") = 9 Then
-                                    mSubPatNo = drAcMast("OBCCharges")
+                                    mSubPatNo = IIf(IsDBNull(drAcMast("OBCCharges")), 0, drAcMast("OBCCharges"))
                                 ElseIf drChgDetails("GroupCode") = 10 Then
                                     mSubPatNo = IIf(IsDBNull(drAcMast("FolioCharges")), 0, drAcMast("FolioCharges"))
                                 End If
-                                ' A null or "0" pattern, including a null FolioCharges mapped to 0
-                                ' above, falls back to "001".
+                                ' A null or "0" pattern, including a null column mapped to 0 above,
+                                ' falls back to "001".
                                 If IsDBNull(mSubPatNo) Or mSubPatNo = "0" Then mSubPatNo = vcDefMstSubPatNo
                                 mvarAcName = drAcMast("Name")
                                 mvarOpDt = drAcMast("OpeningDate")
