@@ -392,7 +392,7 @@ Partial Public Class bChargeCalcARS
                         tmpNar = "Cr PL for chg.type Commitment"
                         ' The previous branch is credited with the sum of its saved debits before
                         ' the switch to the new branch.
-                        sSaveDailyTrn(mLastChgAmt, 3, tmpNar, pPLAcNo, 15, mLastBrCode, isImClosureChg, mErrTrnms, mTCnt, 0, "", 0)
+                        If Not sSaveDailyTrn(mLastChgAmt, 3, tmpNar, pPLAcNo, 15, mLastBrCode, isImClosureChg, mErrTrnms, mTCnt, 0, "", 0) Then ApplyChargesForCommitment = False
 
                     End If
                     mLastBrCode = Left(drNew("Acno"), 4)
@@ -443,7 +443,7 @@ Partial Public Class bChargeCalcARS
 
                 Dim tmpNar As String
                 tmpNar = "Cr PL for chg.type Commitment"
-                sSaveDailyTrn(mLastChgAmt, 3, tmpNar, pPLAcNo, 15, mLastBrCode, isImClosureChg, mErrTrnms, mTCnt, 0, "", 0)
+                If Not sSaveDailyTrn(mLastChgAmt, 3, tmpNar, pPLAcNo, 15, mLastBrCode, isImClosureChg, mErrTrnms, mTCnt, 0, "", 0) Then ApplyChargesForCommitment = False
 
 
             End If
