@@ -390,7 +390,7 @@ ExitProc:
                 If ChCnt <> CInt(Left(tRow.Item("Acno"), 4)) Then
                     If DrPLSum > 0 Then
                         ChgCreditMsg = "Cr PL for chg.type Commitment"
-                        sSaveDailyTrn(CDec(DrPLSum), 3, ChgCreditMsg, CDbl(pPLAcNo), CInt(15), ChCnt, DrParta, loopCount, slCnt, CLng(0), CStr(""), CDec(0))
+                        If Not sSaveDailyTrn(CDec(DrPLSum), 3, ChgCreditMsg, CDbl(pPLAcNo), CInt(15), ChCnt, DrParta, loopCount, slCnt, CLng(0), CStr(""), CDec(0)) Then ApplyChargesForCommitment = False
                     End If
                     ChCnt = CInt(Left(tRow.Item("Acno"), 4))
                     DrPLSum = 0
@@ -426,7 +426,7 @@ ExitProc:
             ' reaches.
             If DrPLSum > 0 Then
                 ChgCreditMsg = "Cr PL for chg.type Commitment"
-                sSaveDailyTrn(CDec(DrPLSum), 3, ChgCreditMsg, CDbl(pPLAcNo), CInt(15), ChCnt, DrParta, loopCount, slCnt, CLng(0), CStr(""), CDec(0))
+                If Not sSaveDailyTrn(CDec(DrPLSum), 3, ChgCreditMsg, CDbl(pPLAcNo), CInt(15), ChCnt, DrParta, loopCount, slCnt, CLng(0), CStr(""), CDec(0)) Then ApplyChargesForCommitment = False
             End If
 
         Catch ex As Exception
