@@ -208,6 +208,33 @@ Public Class ChargesJobTests
         Assert.Equal(0D, calc.GetPortfolioChg(BlockPattern, SubPattern, WorkingDate, WorkingDate, 250000D))
     End Sub
 
+    ' A portfolio slab priced by percentage alone (1%, no block size, no flat amount): 2500 is charged
+    ' 25, by the ARS copy of the engine as by the other.
+    <Fact>
+    Public Sub APercentageOnlyPortfolioSlabIsChargedOnTheAmount()
+        Client.Run(AddressOf PercentageScenario)
+    End Sub
+
+    Private Shared Sub PercentageScenario()
+        Const PercentOnly As String = "2"
+        Dim sp As New bChargesSubPattern
+        If Not sp.GetRecord(BlockPattern, PercentOnly) Then
+            sp = New bChargesSubPattern With {.PatternNo = BlockPattern, .SubPatternNo = PercentOnly, .Description = "J23 PERCENT ONLY",
+                .ApplyAmtType = 6, .Operator1 = 1}
+            Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+            Dim slab As New bChargesSubPatternSlab
+            Dim slabs As DataTable = slab.GetEmptySlab()
+            Dim row As DataRow = slabs.NewRow()
+            row("PatternNo") = BlockPattern : row("SubPatternNo") = PercentOnly : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = 0 : row("SlabTo") = 1000000D : row("Fixed") = 0 : row("Flat") = 0 : row("Free") = 0
+            row("PerUnitCharge") = 0 : row("BlockNo") = 0 : row("BlockCharge") = 0 : row("Percentage") = 1D : row("Minimum") = 0 : row("Maximum") = 0
+            slabs.Rows.Add(row)
+            Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+        End If
+        Assert.Equal(25D, New bChargeCalcARS().GetPortfolioChg(BlockPattern, PercentOnly, WorkingDate, WorkingDate, 2500D))
+        Assert.Equal(25D, New bChargeCalc().GetPortfolioChg(BlockPattern, PercentOnly, WorkingDate, WorkingDate, 2500D))
+    End Sub
+
     ' The same slabs priced on a value of 2500: with no flat amount the blocks are charged, 2.5 at 10.
     <Fact>
     Public Sub ASlabWithoutAFlatChargeIsPricedByItsBlocks()
