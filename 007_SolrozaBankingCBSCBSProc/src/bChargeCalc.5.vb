@@ -267,7 +267,11 @@ Partial Public Class bChargeCalc
                 ' Usage is converted to blocks and the free blocks are taken off. For example,
                 ' 250 entries with BlockNo 50 and Free 2 give 5 - 2 = 3 chargeable blocks.
                 ' Free is not subtracted from a zero count.
-                dblAmt = dblResult / row.Item("BlockNo")
+                If row.Item("BlockNo") > 0 Then
+                    dblAmt = dblResult / row.Item("BlockNo")
+                Else
+                    dblAmt = dblResult
+                End If
                 If dblAmt > 0 Then
                     dblAmt = dblAmt - IIf(IsDBNull(row.Item("Free")), 0, row.Item("Free"))
                 End If
