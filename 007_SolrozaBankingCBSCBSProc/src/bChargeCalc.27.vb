@@ -198,8 +198,7 @@ Partial Public Class bChargeCalc
                     If rsSlab.Item("PerUnitCharge") > 0 Then
                         ' The per-unit charge is taken on mTotalAmount, not on the count left
                         ' after Free.
-                        mFinalAmount = mTotalAmount
-                        mTotalCharges = mFinalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
+                        mTotalCharges = mTotalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
                     End If
                     ' As in the locker charge, a Percentage or block rate replaces the per-unit
                     ' charge when the count is positive.
