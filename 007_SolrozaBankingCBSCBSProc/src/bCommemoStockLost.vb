@@ -340,8 +340,9 @@ Public Class bCommemoStockLost
     ''' Authorises a loss entry. The order is fixed: the operator check, then the stock reduction,
     ''' then the debit/credit voucher pair, then saving the record. pSpr is recorded as supervisor
     ''' and also as operator on both vouchers. The voucher amount is pAmt from the caller, not the
-    ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing,
-    ''' the supervisor equals the entry operator, the code is not in the master, or the save fails.
+    ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing or
+    ''' already authorised, the supervisor equals the entry operator, the code is not in the master,
+    ''' a branch other than 9999 has no currency record, or the save fails.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal, ByVal pBrCode As Integer) As Boolean
         Dim clsStockDt As New bCommemoStockDtl
@@ -354,6 +355,9 @@ Public Class bCommemoStockLost
                 ' when they match.
                 If Me.SPR = Me.OPR Then
                     strError = "Entry Operator and Authoriser can not be same|"
+                    Exit Function
+                ElseIf Me.Authorised = 1 Then
+                    strError = "Record Already Authorised|"
                     Exit Function
                 Else
                     ' Pass and Reject both set Authorised to 1. Status tells them apart: 0 for
@@ -379,6 +383,9 @@ Public Class bCommemoStockLost
                     Dim BrInvAcNo As Double
                     If clsBranchWise.GetRecord(BranchCode, pCurr) Then
                         BrInvAcNo = clsBranchWise.ReceivedGLACNO
+                    ElseIf BranchCode <> 9999 Then
+                        strError = "Branch Currency Record Not Found|"
+                        Exit Function
                     End If
                     ' NoOfUnits is passed as the stock quantity, so stock moves by units, not by
                     ' money.
