@@ -305,9 +305,9 @@ Public Class bcommemoStockReceived
     End Function
 
     ''' <summary>
-    ''' Returns False with strError set when the record is missing, when the authoriser is the entry
-    ''' operator, or when the save fails. pAmt is the voucher amount; the stock change uses
-    ''' NoOfUnits.
+    ''' Returns False with strError set when the record is missing or already authorised, when the
+    ''' authoriser is the entry operator, when the code is not in the master, or when the save
+    ''' fails. pAmt is the voucher amount; the stock change uses NoOfUnits.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal) As Boolean
         Dim lBalGlAcNo As Double
@@ -323,17 +323,24 @@ Public Class bcommemoStockReceived
                     strError = "Entry Operator and Authoriser can not be same|"
                     Exit Function
                 End If
+                If Me.Authorised = 1 Then
+                    strError = "Record Already Authorised|"
+                    Exit Function
+                End If
                 Me.Authorised = 1
                 Me.AuthoTime = Now
                 Me.AuthoNode = pTerminal
                 ' Status 0 marks a passed entry and Reject uses 9. Both set Authorised to 1, so
                 ' only Status tells them apart.
                 Me.Status = 0
-                ' If no master record matches the trimmed code, both account numbers stay 0 and
-                ' are passed to the vouchers as 0.
+                ' If no master record matches the trimmed code, nothing is posted and strError is
+                ' set.
                 If bCommemoRativemst.GetRecordCode(CommemoCode.ToString().Trim(), Nothing) Then
                     lBalGlAcNo = bCommemoRativemst.BalanceGlAcno
                     lCreditGLAcNo = bCommemoRativemst.CreditGLAcno
+                Else
+                    strError = "Commemorative Code Not Found|"
+                    Exit Function
                 End If
                 ' Stock and vouchers are posted before this row is saved. If the save below
                 ' returns False, nothing here reverses them.
