@@ -332,6 +332,10 @@ Public Class bCommBranchInWard
                     strError = "Entry Operator and Authoriser can not be same" & "|"
                     Exit Function
                 End If
+                If Authorised = 1 Then
+                    strError = "Record Already Authorised" & "|"
+                    Exit Function
+                End If
 
                 ' Pass and Reject both set Authorised to 1. Status tells them apart: 0 when
                 ' passed, 9 when rejected.
@@ -339,16 +343,21 @@ Public Class bCommBranchInWard
                 AuthoTime = Now
                 AuthoNode = pTerminal
                 Status = 0
-                ' If the commemorative master is not found, lgCurrencyType stays Nothing and
-                ' dblDrAcNo stays 0. If the branch currency row is not found, dblCrAcNo stays 0.
-                ' Later steps still run with those values.
+                ' If the commemorative master or the branch currency row is not found, nothing is
+                ' posted and strError is set.
                 If bCommemoRativeMst.GetRecordCode(CommemoCode.ToString.Trim) Then
                     dblDrAcNo = bCommemoRativeMst.BalanceGlAcno
                     lgCurrencyType = bCommemoRativeMst.Currency.ToString.Trim
+                Else
+                    strError = "Commemorative Master Record Not Found" & "|"
+                    Exit Function
                 End If
 
                 If bCurrWiseBranchDtl.GetRecord(BranchCode, lgCurrencyType) Then
                     dblCrAcNo = bCurrWiseBranchDtl.ReceivedGLACNO
+                Else
+                    strError = "Branch Currency Record Not Found" & "|"
+                    Exit Function
                 End If
 
                 ' Stock and vouchers are written before the dispatch row is saved. If the save
@@ -574,6 +583,10 @@ Public Class bCommBranchInWard
                     strError = "Entry Operator and Authoriser can not be same" & "|"
                     Exit Function
                 End If
+                If Authorised = 1 Then
+                    strError = "Record Already Authorised" & "|"
+                    Exit Function
+                End If
 
                 Authorised = 1
                 AuthoTime = Now
@@ -581,14 +594,23 @@ Public Class bCommBranchInWard
                 Status = 0
                 If bCommemoRativeMst.GetRecordCode(CommemoCode.ToString.Trim) Then
                     lgCurrencyType = bCommemoRativeMst.Currency.ToString.Trim
+                Else
+                    strError = "Commemorative Master Record Not Found" & "|"
+                    Exit Function
                 End If
-                ' If either lookup fails, the matching account number stays 0.
+                ' If either lookup fails, nothing is posted and strError is set.
                 If bCashierAccounts.GetRecord(BranchCode, pTellerCode, lgCurrencyType) Then
                     dblDrAcNo = bCashierAccounts.TellerGLAcNo
+                Else
+                    strError = "Cashier Account Record Not Found" & "|"
+                    Exit Function
                 End If
 
                 If bCurrWiseBranchDtl.GetRecord(BranchCode, lgCurrencyType) Then
                     dblCrAcNo = bCurrWiseBranchDtl.ReceivedGLACNO
+                Else
+                    strError = "Branch Currency Record Not Found" & "|"
+                    Exit Function
                 End If
 
                 Call UpdateTellerBrStockDetail(BranchCode, CommemoCode, NoOfUnits, pTellerCode)
