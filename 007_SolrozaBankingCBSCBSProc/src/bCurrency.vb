@@ -49,8 +49,8 @@ Public Class bCurrency
     Public NostroGLAcName As String
     Private mvarGovtTrnGLAcno As Double 'local copy
     ''' <summary>
-    ''' Filled by GetRecord only when the income account is above 0. It is not written back by
-    ''' FillRs.
+    ''' Filled by GetRecord and GetRecordByNumCode when the income account is above 0, else
+    ''' cleared. It is not written back by FillRs.
     ''' </summary>
     Public IncomeGLAcName As String
     Private mvarIsLive As Integer 'local copy
@@ -1274,9 +1274,8 @@ Public Class bCurrency
     End Function
     ''' <summary>
     ''' Loads one currency by numeric code. Rows.Count is used as a Boolean, so any nonzero count
-    ''' counts as found. When nothing is found the function returns its default, False. Only
-    ''' NostroGLAcName is looked up, and only for an account above 0. IncomeGLAcName is not touched
-    ''' here.
+    ''' counts as found. When nothing is found the function returns its default, False.
+    ''' NostroGLAcName and IncomeGLAcName are looked up for an account above 0 and cleared otherwise.
     ''' </summary>
     Public Function GetRecordByNumCode(ByVal pCode As Integer) As Boolean
         Dim objCurrency As CBSData.dCurrency
@@ -1286,7 +1285,8 @@ Public Class bCurrency
             ' A count of 0 converts to False, any other count to True.
             If rsMain.Rows.Count Then
                 Call FillProperties()
-                If mvarNostroGLAcno > 0 Then NostroGLAcName = gAccountName(mvarNostroGLAcno)
+                If mvarNostroGLAcno > 0 Then NostroGLAcName = gAccountName(mvarNostroGLAcno) Else NostroGLAcName = ""
+                If mvarIncomeGLAcno > 0 Then IncomeGLAcName = gAccountName(mvarIncomeGLAcno) Else IncomeGLAcName = ""
                 GetRecordByNumCode = True
             End If
         Catch ex As Exception
