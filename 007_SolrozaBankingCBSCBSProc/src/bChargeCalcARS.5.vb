@@ -250,7 +250,11 @@ Partial Public Class bChargeCalcARS
                 ' Blocks are the base divided by the slab's BlockNo, less the slab's Free count.
                 ' For example, a base of 45 with BlockNo 10 gives 4.5 blocks, and with Free 2 that
                 ' leaves 2.5.
-                vBlocks = vBaseAmt / vSlabRow("BlockNo")
+                If vSlabRow("BlockNo") > 0 Then
+                    vBlocks = vBaseAmt / vSlabRow("BlockNo")
+                Else
+                    vBlocks = vBaseAmt
+                End If
                 ' Free units are subtracted only from a positive block count. If the result goes
                 ' negative, no block or percentage charge is added below.
                 If vBlocks > 0 Then
