@@ -55,8 +55,8 @@ Public Class bGuardianColl
     End Function
 
     ''' <summary>
-    ''' The remaining keys are not renumbered. Add's next key is Count+1, so after removing any item
-    ''' but the last, a later Add can reuse a live key and throw.
+    ''' The remaining keys are not renumbered. Add's next key is Count+1, or the next number no
+    ''' item holds.
     ''' </summary>
     Public Function Delete(ByVal Index As Short) As Boolean
         mcolGuardian.Remove(Index)
@@ -73,6 +73,9 @@ Public Class bGuardianColl
             objItem = New iGuardian
             ' For example, with 3 items the new item's key is "4".
             ItemCount = Count() + 1
+            Do While mcolGuardian.Contains(CStr(ItemCount))
+                ItemCount = ItemCount + 1
+            Loop
             objItem = New iGuardian
             With objItem
                 .Auto = pAuto
