@@ -71,10 +71,12 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
 			Dim l_BillPayment As New Enums.iICCRemDtl
 			Dim l_Index As Short
 
-			' The key is Count + 1 as text, e.g. "4" for the fourth entry. It stays unique only
-			' while entries are removed from the end, as RemoveContents does; a duplicate key
-			' makes Add throw.
+			' The key is Count + 1 as text, e.g. "4" for the fourth entry, or the next number no
+			' entry holds.
 			l_Index = Count + 1
+			Do While mColICCRem.Contains(CStr(l_Index))
+				l_Index = l_Index + 1
+			Loop
 			With l_BillPayment
 				.BatchNo = pBatchNo
 				.cType1 = pCType
