@@ -77,13 +77,17 @@ Public Class bInsSlabDtlColl
         End Try
     End Function
     ''' <summary>
-    ''' The current InsSlabDtlObj is stored by reference under key Count + 1. Call
-    ''' NewInsuranceDtlInit before filling the next item, or both entries share one object.
+    ''' The current InsSlabDtlObj is stored by reference under key Count + 1, or the next number
+    ''' no member holds. Call NewInsuranceDtlInit before filling the next item, or both entries
+    ''' share one object.
     ''' </summary>
     Public Function Add() As Boolean
         Try
             Dim Index As Short
             Index = Count() + 1
+            Do While mcolInsuranceSlabDtl.Contains(CStr(Index))
+                Index = Index + 1
+            Loop
             mcolInsuranceSlabDtl.Add(InsSlabDtlObj, CStr(Index))
             Return True
         Catch ex As Exception
