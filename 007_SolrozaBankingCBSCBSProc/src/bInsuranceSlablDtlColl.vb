@@ -81,6 +81,9 @@ Partial Public Class bInsuranceSlablDtlColl
             If Not IsNothing(IsNewCustSecLine) Then blnNewCstSecLine = IsNewCustSecLine
             'Get New Code Key
             lngNewKey = Count + 1
+            Do While mcolInsuranceSlabDtl.Contains(CStr(lngNewKey))
+                lngNewKey = lngNewKey + 1
+            Loop
             NewMember = MyObjInsSlabDtl
             'Add the New Member To The Collection
             mcolInsuranceSlabDtl.Add(NewMember, CStr(lngNewKey))
