@@ -78,6 +78,9 @@ Public Class bIntroducerColl
         Try
             objIntroducer = New iIntroducer
             iLotID = CType(Me.Count + 1, Short)
+            Do While mcolIntroducer.Contains(CStr(iLotID))
+                iLotID = CType(iLotID + 1, Short)
+            Loop
 
             With objIntroducer
                 .BranchCode = pBranchCode
@@ -91,8 +94,6 @@ Public Class bIntroducerColl
                 .IntroducedByAcno = CType(Val(pIntroducedByAcno), Int64)
             End With
 
-            ' Keys stay unique only while items are added after the collection is emptied, as
-            ' FillCollection does.
             mcolIntroducer.Add(objIntroducer, CStr(iLotID))
 
             Return True
