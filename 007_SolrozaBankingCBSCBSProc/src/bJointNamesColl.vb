@@ -48,8 +48,11 @@ Public Class bJointNamesColl
                      Optional ByRef pDepositNumber As Object = Nothing) As Boolean
         Try
             ' The key is Count + 1, e.g. "3" when two holders are held. After a middle item is
-            ' deleted, this key can match one still in use, and Collection.Add then throws.
+            ' deleted, a key still in use is skipped for the next free number.
             Dim intMaxNo As Int16 = CType(Me.Count + 1, Int16)
+            Do While mcolJointNames.Contains(CStr(intMaxNo))
+                intMaxNo = CType(intMaxNo + 1, Int16)
+            Loop
             Dim objJN As bJointNames
             objJN = New bJointNames
             With objJN
