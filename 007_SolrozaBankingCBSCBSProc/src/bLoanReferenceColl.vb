@@ -119,8 +119,11 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
         Dim objLoanReference As Object
         Try
             ' The key is the position at the time of adding. After a middle entry is deleted,
-            ' Count + 1 can equal a key still in use, and Collection.Add then throws.
+            ' Count + 1 can equal a key still in use; the next free number is taken then.
             Index = CShort(Count + 1)
+            Do While mcolLoanReference.Contains(CStr(Index))
+                Index = CShort(Index + 1)
+            Loop
             'Create a object
             objLoanReference = New bLoanReference
             'Set the properties passed into the method
