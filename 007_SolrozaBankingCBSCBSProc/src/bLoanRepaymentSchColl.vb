@@ -53,6 +53,9 @@ Public Class bLoanRepaymentSchColl
         Try
             oItem = New bLoanRepaymentsSchedule
             strKey = Count + 1
+            Do While mcolLoanRepaymentSch.Contains(CStr(strKey))
+                strKey = strKey + 1
+            Loop
             ' The stored object is MyLoanRepaymentSch, not the one created above, so the
             ' caller must fill MyLoanRepaymentSch before calling Add.
             oItem = MyLoanRepaymentSch
