@@ -72,11 +72,12 @@ Public Class bNomineesColl
         Dim pNominees As bNominees
 
         Try
-            ' The key is Count + 1 when the item is added, e.g. "4" when three items exist. Keys
-            ' stay unique only while items are appended after a clear. Deleting a middle item and
-            ' adding again can repeat a key still in use, and Collection.Add rejects a duplicate
-            ' key.
+            ' The key is Count + 1 when the item is added, e.g. "4" when three items exist, or the
+            ' next number no item holds.
             strNewKey = Count + 1 'get the new Key
+            Do While mcolNominees.Contains(CStr(strNewKey))
+                strNewKey = strNewKey + 1
+            Loop
             pNominees = New bNominees
             With pNominees
                 .Auto_Renamed = pAuto
