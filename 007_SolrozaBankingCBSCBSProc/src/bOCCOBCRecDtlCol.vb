@@ -93,9 +93,12 @@ Public Class bOCCOBCRecDtlCol
         Dim nextItemNum As Short
 
         Try
-            ' Records are keyed by their position as text, e.g. "3" for the third. Keys stay
-            ' unique only while records are removed from the end, as RemoveContents does.
+            ' Records are keyed by their position as text, e.g. "3" for the third, or by the next
+            ' number no record holds.
             nextItemNum = Count() + 1
+            Do While mcolOCCOBCRec.Contains(CStr(nextItemNum))
+                nextItemNum = nextItemNum + 1
+            Loop
 
             With objOCCOBCRec
                 .OCCReceivetransactionCode = pOCCReceivetransactionCode
