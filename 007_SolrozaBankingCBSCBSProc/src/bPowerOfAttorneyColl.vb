@@ -54,6 +54,9 @@ Partial Public Class bPowerOfAttorneyColl
 
             'set the properties passed into the method
             intCount = Count + 1
+            Do While mcolPowerOfAttorney.Contains(CStr(intCount))
+                intCount = intCount + 1
+            Loop
             With objNewMember
                 .AutoID = pAuto
                 .BranchCode = pBranchCode
@@ -67,7 +70,7 @@ Partial Public Class bPowerOfAttorneyColl
                 .EffectiveDate = pEffectiveDate
             End With
             ' The key is the 1-based position as a string at the time the entry is added, for
-            ' example "3" for the third entry.
+            ' example "3" for the third entry, or the next number no entry holds.
             mcolPowerOfAttorney.Add(objNewMember, CStr(intCount))
             Add = True
         Catch ex As Exception
