@@ -112,6 +112,9 @@ Public Class bRemarksColl
 
         Try
             intCount = Count + 1
+            Do While mcolRemarks.Contains(CStr(intCount))
+                intCount = intCount + 1
+            Loop
             objRemark = New bRemarks
 
             With objRemark
@@ -131,8 +134,7 @@ Public Class bRemarksColl
                 Else
                     .DepositNumber = Val(pDepositNumber)
                 End If
-                ' The key is the count plus one, as text. If a key is already in use, the Add
-                ' fails.
+                ' The key is the count plus one, as text, or the next number no remark holds.
                 mcolRemarks.Add(objRemark, intCount)
             End With
 
