@@ -336,9 +336,11 @@ Public Class bSecurityDataColl
             Dim objSecData As bSecurityData
 
             objSecData = New bSecurityData
-            ' The key is the position at insertion time. Collection rejects a key that is already
-            ' present.
+            ' The key is the position at insertion time, or the next number no item holds.
             lIndex = Count + 1
+            Do While mcolSecDataColl.Contains(CStr(lIndex))
+                lIndex = lIndex + 1
+            Loop
 
             With objSecData
                 .Acno = SecDataObj.Acno
