@@ -202,6 +202,9 @@ Public Class bSecurityDetailsColl
             End If
             'Its used for a key
             strKey = (Count + 1)
+            Do While mcolSecurityDt.Contains(CStr(strKey))
+                strKey = strKey + 1
+            Loop
             objSecurityDetails = MyObjSecDtl
             mcolSecurityDt.Add(objSecurityDetails, CStr(strKey), , )
             ' The item is already in the collection when this write runs, so a failing write
