@@ -324,10 +324,11 @@ Public Class bSecurityMastDetColl
 
         Try
             ObjSecMastDet = New bSecurityMastDet
-            ' Keys are the text of Count + 1 and stay unique only while items are appended or
-            ' cleared through RemoveContents. If the key is already present, Collection.Add
-            ' raises.
+            ' Keys are the text of Count + 1, or of the next number no item holds.
             Index = Count + 1
+            Do While mcolSecDataColl.Contains(CStr(Index))
+                Index = Index + 1
+            Loop
             'Add in collection
             With ObjSecMastDet
                 .SecurityId = SecDataObj.SecurityId
