@@ -200,6 +200,9 @@ Public Class bSignatoriesColl
         Try
             'Checking index
             Index = Count + 1
+            Do While mcolSignatories.Contains(CStr(Index))
+                Index = Index + 1
+            Loop
 
             'Creating a new object
             objSignatories = New bSignatories
@@ -231,8 +234,8 @@ Public Class bSignatoriesColl
             intSrNo = IIf(IsNothing(pDepositNumber) = True, 0, Val(pDepositNumber & ""))
 
 
-            ' The key is the item's 1-based position, for example "3" for the third item added.
-            ' Adding a key that already exists raises an error.
+            ' The key is the item's 1-based position, for example "3" for the third item added,
+            ' or the next number no item holds.
             mcolSignatories.Add(objSignatories, CStr(Index))
             objSignatories = Nothing
             Return True
