@@ -74,6 +74,9 @@ Partial Public Class bSignaturesColl
 
 
                 lNextORder = .Count + 1
+                Do While mcolSignatures.Contains(CStr(lNextORder))
+                    lNextORder = lNextORder + 1
+                Loop
 
 
                 objSignature = New bSignatures
@@ -103,7 +106,7 @@ Partial Public Class bSignaturesColl
                     .EmpCode = pEmpCode
 
                     ' The key is the position the item takes when appended, as text; the third
-                    ' item gets key "3".
+                    ' item gets key "3". A number another item holds is skipped.
                     mcolSignatures.Add(objSignature, CStr(lNextORder))
 
                 End With
