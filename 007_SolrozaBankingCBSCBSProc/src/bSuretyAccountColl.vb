@@ -62,6 +62,9 @@ Public Class bSuretyAccountColl
 
         Try
             lngNewIndex = Count() + 1
+            Do While mcolSuretyAccount.Contains(CStr(lngNewIndex))
+                lngNewIndex = lngNewIndex + 1
+            Loop
 
             objResources = New bSuretyAccount
             With objResources
@@ -72,7 +75,8 @@ Public Class bSuretyAccountColl
                 .Status = pStatus
             End With
 
-            ' The key is the 1-based position at the time of adding, converted to text.
+            ' The key is the 1-based position at the time of adding, or the next number no item
+            ' holds, converted to text.
             mcolSuretyAccount.Add(objResources, lngNewIndex)
             Add = True
         Catch ex As Exception
