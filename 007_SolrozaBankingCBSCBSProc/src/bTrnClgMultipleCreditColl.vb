@@ -65,8 +65,9 @@ Public Class bTrnClgMultipleCreditColl
 	End Function
 	
 	''' <summary>
-	''' This stores the current MyObjTrnClgMultipleCr under the key Count+1. Call
-	''' NewTrnClgMultipleCrInit before each Add, or the same instance is stored again.
+	''' This stores the current MyObjTrnClgMultipleCr under the key Count+1, or the next number
+	''' no entry holds. Call NewTrnClgMultipleCrInit before each Add, or the same instance is
+	''' stored again.
 	''' </summary>
 	Public Function Add() As Boolean
 		
@@ -75,6 +76,9 @@ Public Class bTrnClgMultipleCreditColl
             Dim objTrnClgMultipleCr As bTrnClgMultipleCredit
 
             intIndex = Count() + 1
+            Do While mcolTrnMultipleCr.Contains(CStr(intIndex))
+                intIndex = intIndex + 1
+            Loop
             objTrnClgMultipleCr = MyObjTrnClgMultipleCr
             mcolTrnMultipleCr.Add(objTrnClgMultipleCr, intIndex)
             Add = True
