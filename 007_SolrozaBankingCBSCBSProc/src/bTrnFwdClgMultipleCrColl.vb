@@ -59,9 +59,11 @@ Public Class bTrnFwdClgMultipleCrColl
             Dim PRINDEX As Short 'this is the primay key for collection
             Dim tmpNew As bTrnFwdClgMultipleCredit
 
-            ' Count + 1 stays a unique key only while entries are removed from the end, as
-            ' RemoveContents does.
+            ' The key is Count + 1, or the next number no entry holds.
             PRINDEX = Count + 1
+            Do While mcolTrnMultipleCr.Contains(CStr(PRINDEX))
+                PRINDEX = PRINDEX + 1
+            Loop
             tmpNew = MyObjTrnClgMultipleCr
             mcolTrnMultipleCr.Add(tmpNew, PRINDEX)
             Add = True
