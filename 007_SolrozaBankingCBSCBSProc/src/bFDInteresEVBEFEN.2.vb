@@ -308,9 +308,9 @@ continue_at_noMaturityDate:
                             objAcData.GetRecord(pAcNo, , 0)
                         End If
                     End If
-                    ' This tests the running total vCurIntProv, not this deposit's provision. So a
-                    ' later deposit with zero provision can still write a projection.
-                    If (vCurIntProv <> 0) And (IsForTDSProjection = False) And (mvarFromDatacenter = True) Then
+                    ' The projection record is written only when this deposit's own provision
+                    ' is nonzero.
+                    If (Math.Round(vProvAmount, 2) <> 0) And (IsForTDSProjection = False) And (mvarFromDatacenter = True) Then
                         With objIntProj
                             .Acno = pAcNo
                             .DepositNumber = objDeposit.DepositNumber
