@@ -85,7 +85,7 @@ Public Class bLoanRatePatternFixedFloat : Inherits BusinessCommon
                     rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate9))
                 ElseIf GetDoubleValue(rsChangeList.Rows(m)!upto10) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsChangeList.Rows(m)!upto10), CDate(rsChangeList.Rows(m)!firstinstdate)) = dtWorkingDate Then
                     rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate10))
-                ElseIf DateAdd(DateInterval.Month, GetDoubleValue(rsChangeList.Rows(m)!upto10), CDate(rsChangeList.Rows(m)!firstinstdate)) = dtWorkingDate Then
+                ElseIf GetDoubleValue(rsChangeList.Rows(m)!upto10) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsChangeList.Rows(m)!upto10), CDate(rsChangeList.Rows(m)!firstinstdate)) = dtWorkingDate Then
                     rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate10))
                 End If
                 ' Rows whose interest details or account fail to load are skipped without any
@@ -160,6 +160,7 @@ Public Class bLoanRatePatternFixedFloat : Inherits BusinessCommon
                     .GenerateNewSchd(.Acno, IIf(.DueInstalment = 0, 1, .DueInstalment + 1), intOperatorId, True, , , True, dActualPrincipal)
                 End With
             Next
+            ChangeRateforFixedFloat = True
         Catch exp As Exception
             ' Any exception ends the run. No transaction is opened here, so accounts already
             ' handled keep their changes.
@@ -631,7 +632,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto1) <> UptoMonth1) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "Upto1", GetIntegerValue(rsMain.Rows(0)!month1), "Old Month1 : " & GetIntegerValue(rsMain.Rows(0)!month1), UptoMonth1, "New Month1: " & UptoMonth1, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "Upto1", GetIntegerValue(rsMain.Rows(0)!upto1), "Old Month1 : " & GetIntegerValue(rsMain.Rows(0)!upto1), UptoMonth1, "New Month1: " & UptoMonth1, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate1) <> UptoRate1) Then
                 bDataChanged = True
@@ -639,7 +640,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto2) <> UptoMonth2) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto2", GetIntegerValue(rsMain.Rows(0)!month2), "Old month2 : " & GetIntegerValue(rsMain.Rows(0)!month2), UptoMonth2, "New month2: " & UptoMonth2, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto2", GetIntegerValue(rsMain.Rows(0)!upto2), "Old month2 : " & GetIntegerValue(rsMain.Rows(0)!upto2), UptoMonth2, "New month2: " & UptoMonth2, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate2) <> UptoRate2) Then
                 bDataChanged = True
@@ -647,7 +648,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto3) <> UptoMonth3) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto3", GetIntegerValue(rsMain.Rows(0)!month3), "Old month3 : " & GetIntegerValue(rsMain.Rows(0)!month3), UptoMonth3, "New month3: " & UptoMonth3, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto3", GetIntegerValue(rsMain.Rows(0)!upto3), "Old month3 : " & GetIntegerValue(rsMain.Rows(0)!upto3), UptoMonth3, "New month3: " & UptoMonth3, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate3) <> UptoRate3) Then
                 bDataChanged = True
@@ -655,7 +656,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto4) <> UptoMonth4) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto4", GetIntegerValue(rsMain.Rows(0)!month4), "Old month4 : " & GetIntegerValue(rsMain.Rows(0)!month4), UptoMonth4, "New month4: " & UptoMonth4, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto4", GetIntegerValue(rsMain.Rows(0)!upto4), "Old month4 : " & GetIntegerValue(rsMain.Rows(0)!upto4), UptoMonth4, "New month4: " & UptoMonth4, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate4) <> UptoRate4) Then
                 bDataChanged = True
@@ -663,7 +664,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto5) <> UptoMonth5) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto5", GetIntegerValue(rsMain.Rows(0)!month5), "Old month5 : " & GetIntegerValue(rsMain.Rows(0)!month5), UptoMonth5, "New month5: " & UptoMonth5, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto5", GetIntegerValue(rsMain.Rows(0)!upto5), "Old month5 : " & GetIntegerValue(rsMain.Rows(0)!upto5), UptoMonth5, "New month5: " & UptoMonth5, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate5) <> UptoRate5) Then
                 bDataChanged = True
@@ -671,7 +672,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto6) <> UptoMonth6) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto6", GetIntegerValue(rsMain.Rows(0)!month6), "Old month6 : " & GetIntegerValue(rsMain.Rows(0)!month6), UptoMonth6, "New month6: " & UptoMonth6, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto6", GetIntegerValue(rsMain.Rows(0)!upto6), "Old month6 : " & GetIntegerValue(rsMain.Rows(0)!upto6), UptoMonth6, "New month6: " & UptoMonth6, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate6) <> UptoRate6) Then
                 bDataChanged = True
@@ -679,7 +680,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto7) <> UptoMonth7) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto7", GetIntegerValue(rsMain.Rows(0)!month7), "Old month7 : " & GetIntegerValue(rsMain.Rows(0)!month7), UptoMonth7, "New month7: " & UptoMonth7, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto7", GetIntegerValue(rsMain.Rows(0)!upto7), "Old month7 : " & GetIntegerValue(rsMain.Rows(0)!upto7), UptoMonth7, "New month7: " & UptoMonth7, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate7) <> UptoRate7) Then
                 bDataChanged = True
@@ -687,7 +688,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto8) <> UptoMonth8) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto8", GetIntegerValue(rsMain.Rows(0)!month8), "Old month8 : " & GetIntegerValue(rsMain.Rows(0)!month8), UptoMonth8, "New month8: " & UptoMonth8, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto8", GetIntegerValue(rsMain.Rows(0)!upto8), "Old month8 : " & GetIntegerValue(rsMain.Rows(0)!upto8), UptoMonth8, "New month8: " & UptoMonth8, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate8) <> UptoRate8) Then
                 bDataChanged = True
@@ -695,7 +696,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto9) <> UptoMonth9) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto9", GetIntegerValue(rsMain.Rows(0)!month9), "Old month9 : " & GetIntegerValue(rsMain.Rows(0)!month9), UptoMonth9, "New month9: " & UptoMonth9, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto9", GetIntegerValue(rsMain.Rows(0)!upto9), "Old month9 : " & GetIntegerValue(rsMain.Rows(0)!upto9), UptoMonth9, "New month9: " & UptoMonth9, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate9) <> UptoRate9) Then
                 bDataChanged = True
@@ -703,7 +704,7 @@ Err_handle:
             End If
             If (GetIntegerValue(rsMain.Rows(0)!upto10) <> UptoMonth10) Then
                 bDataChanged = True
-                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto10", GetIntegerValue(rsMain.Rows(0)!month10), "Old month10 : " & GetIntegerValue(rsMain.Rows(0)!month10), UptoMonth10, "New month10: " & UptoMonth10, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
+                mDataChange.AddChanges(9999, iBatchID, "LoanRatePatternFixedFloat", "upto10", GetIntegerValue(rsMain.Rows(0)!upto10), "Old month10 : " & GetIntegerValue(rsMain.Rows(0)!upto10), UptoMonth10, "New month10: " & UptoMonth10, Code, , WorkingDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, , Code)
             End If
             If (GetDecimalValue(rsMain.Rows(0)!rate10) <> UptoRate10) Then
                 bDataChanged = True
