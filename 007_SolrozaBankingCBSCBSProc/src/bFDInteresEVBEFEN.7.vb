@@ -269,12 +269,13 @@ Partial Public Class bFDInteresEVBEFEN
                 lTmpOpBal = objBalances.GetOpBalOnDate(pdblAcNo, DateAdd(Microsoft.VisualBasic.DateInterval.Day, 1, pEndDate))
             End If
 
-            ' For recurring deposits the result is the greater of the period minimum and the
-            ' opening balance, e.g. a minimum of 4000 and an opening balance of 5000 give 5000.
+            ' For recurring deposits the result is the lesser of the period minimum and the
+            ' opening balance, e.g. a minimum of 4000 and an opening balance of 5000 give 4000;
+            ' a period with no balance rows (minimum 0) gives the opening balance.
             ' Other deposits use the opening balance alone.
             If pIsForRD Then
                 lTmpMinBal = objBalances.GetMinBalForAcNoPeriod(pdblAcNo, pCutOffDate, pEndDate, False)
-                If lTmpMinBal < lTmpOpBal Then lTmpMinBal = lTmpOpBal
+                If lTmpMinBal > lTmpOpBal OrElse lTmpMinBal = 0 Then lTmpMinBal = lTmpOpBal
             Else
                 lTmpMinBal = lTmpOpBal
             End If
