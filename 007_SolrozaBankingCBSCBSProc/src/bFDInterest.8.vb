@@ -353,11 +353,11 @@ Partial Public Class bFDInterest
                 objBalances.GetOpeningBalForSpecificDates(pdblAcNo, DateAdd(DateInterval.Day, 1, pEndDate), DateAdd(DateInterval.Day, 1, pEndDate), vCurStartBal)
                 vCurStartBal = objBalances.GetOpBalOnDate(pdblAcNo, DateAdd(DateInterval.Day, 1, pEndDate))
             End If
-            ' For recurring deposits the period minimum is used, but the result is never below the
-            ' start balance.
+            ' For recurring deposits the period minimum is used, but the result is never above the
+            ' start balance, which also replaces the 0 given for a period with no balance rows.
             If pIsForRD Then
                 vCurMinBal = objBalances.GetMinBalForAcNoPeriod(pdblAcNo, pCutOffDate, pEndDate, True)
-                If vCurMinBal < vCurStartBal Then vCurMinBal = vCurStartBal
+                If vCurMinBal > vCurStartBal OrElse vCurMinBal = 0 Then vCurMinBal = vCurStartBal
             Else
                 vCurMinBal = vCurStartBal
             End If
