@@ -339,9 +339,10 @@ Partial Public Class bFDInterest_Old
 
             If pIsForRD = True Then
                 lMinCutOffBal = mobjBalTx.GetMinBalForAcNoPeriod(pdblAcNo, pCutOffDate, pEndDate, True)
-                ' For recurring deposits the result is never below the closing balance. Example:
-                ' period minimum 4000, closing 5000 gives 5000.
-                If lMinCutOffBal < lMinBal Then lMinCutOffBal = lMinBal
+                ' For recurring deposits the result is never above the closing balance. Example:
+                ' period minimum 4000, closing 5000 gives 4000; a period with no balance rows
+                ' (minimum 0) gives the closing balance.
+                If lMinCutOffBal > lMinBal OrElse lMinCutOffBal = 0 Then lMinCutOffBal = lMinBal
                 GetMinBalBetweenDate = lMinCutOffBal
             Else
                 GetMinBalBetweenDate = lMinBal
