@@ -417,9 +417,8 @@ Partial Public Class bFDInterest
 
                             'Storing Party Wise prov
                             If mvarFromDatacenter = True Then
-                                ' vCurIntProv is the running total for all deposits, so once
-                                ' it is nonzero every later deposit is stored as well.
-                                If vCurIntProv <> 0 And IsForTDSProjection = False Then
+                                ' Stored only when this deposit's own provision is nonzero.
+                                If Math.Round(vIntAmount, 2) <> 0 And IsForTDSProjection = False Then
                                     With objPartyWiseProjection
                                         .Acno = pAcNo
                                         .DepositNumber = objDeposit.DepositNumber
