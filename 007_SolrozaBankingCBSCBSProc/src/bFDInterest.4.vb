@@ -894,10 +894,9 @@ ship_rdate:
                                 vCurIntProv = vCurIntProv + Math.Round(decTotIntApp, 2)
                                 vCurIntOpen = vCurIntOpen + Math.Round(objDeposit.InterestAmount, 2)
 
-                                ' vCurIntProv is a running total. Once any deposit has produced
-                                ' interest, each later deposit writes a row here even when its own
-                                ' interest is 0.
-                                If vCurIntProv <> 0 And IsForTDSProjection = False And mvarFromDatacenter = True Then
+                                ' A row is written only when this deposit's own interest is
+                                ' nonzero.
+                                If Math.Round(decTotIntApp, 2) <> 0 And IsForTDSProjection = False And mvarFromDatacenter = True Then
                                     objinterestProjection = New dInterestProjection
                                     If objAcType.IsFloatingFD <> False Then
                                         objinterestProjection.InsertRecord(pAcNo, objDeposit.DepositNumber,
