@@ -360,8 +360,8 @@ Partial Public Class bFDInterest_Old
                                 End If
 
                                 ' A projection row is written only for datacenter runs that are
-                                ' not TDS projections.
-                                If vCurIntProv <> 0 And Not IsForTDSProjection And mvarFromDatacenter Then
+                                ' not TDS projections, when this deposit's own provision is nonzero.
+                                If Math.Round(TmpApplyProvAmount, 2) <> 0 And Not IsForTDSProjection And mvarFromDatacenter Then
                                     With intProjectionData
                                         .Acno = pAcNo
                                         .DepositNumber = objDeposit.DepositNumber
