@@ -512,11 +512,9 @@ Partial Public Class bFDInterest_Old
                                     vCurIntDue = vCurIntDue + Math.Round(objDeposit.InterestAmount, 2)
                                     vCurIntProv = vCurIntProv + Math.Round(dblIntAmt, 2)
                                     vCurIntOpen = vCurIntOpen + Math.Round(objDeposit.InterestAmount, 2)
-                                    ' This tests the running total vCurIntProv, not this
-                                    ' deposit's interest. Once an earlier deposit has added
-                                    ' interest, later deposits with no interest also get a
-                                    ' projection row.
-                                    If Not (vCurIntProv = 0) And Not (IsForTDSProjection) And mvarFromDatacenter Then
+                                    ' A projection row is written only when this deposit's own
+                                    ' interest is nonzero.
+                                    If Not (Math.Round(dblIntAmt, 2) = 0) And Not (IsForTDSProjection) And mvarFromDatacenter Then
                                         'Insert data for project Interest.
                                         With objInterestProjectionDtl
                                             .Acno = pAcNo
