@@ -141,6 +141,7 @@ Partial Public Class bChargeCalcARS
         Dim vSlabRow As DataRow
         Dim vBaseAmt As Double
         Dim vTotalAmt As Decimal
+        Dim vFixedAdded As Decimal ' Fixed amount included in the charge
         Dim vBlocks As Double
         Dim vRoundOff As Decimal
         Dim vFree As Integer
@@ -279,6 +280,7 @@ Partial Public Class bChargeCalcARS
                     ' block count is positive.
                     If vBlocks - vblocksFloor > 0 Then
                         vTotalAmt = vTotalAmt + vSlabRow("Fixed")
+                        vFixedAdded = vSlabRow("Fixed")
                     End If
 
                 Else
@@ -295,6 +297,7 @@ Partial Public Class bChargeCalcARS
                         End If
                     End If
                     vTotalAmt = vTotalAmt + vSlabRow("Fixed")
+                    vFixedAdded = vSlabRow("Fixed")
                 End If
 
                 ' A Minimum or Maximum of zero or less means no cap. The minimum is tested first,
@@ -327,9 +330,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(lngCount)("SlabFrom") = vSlabRow("SlabFrom")
                     .Rows(lngCount)("SlabTo") = vSlabRow("SlabTo")
                     .Rows(lngCount)("FlatCharge") = vSlabRow("Flat")
-                    ' CalculatedCharges excludes the slab's Fixed amount; FinalApplChg includes
-                    ' it.
-                    .Rows(lngCount)("CalculatedCharges") = vTotalAmt - vSlabRow("Fixed")
+                    ' CalculatedCharges excludes any Fixed amount added to the charge;
+                    ' FinalApplChg includes it.
+                    .Rows(lngCount)("CalculatedCharges") = vTotalAmt - vFixedAdded
                     .Rows(lngCount)("FinalApplChg") = vTotalAmt
                 End With
             End If   'ARs
