@@ -27,6 +27,7 @@ Partial Public Class bChargeCalcARS
 
             Dim dataobject As New DChargeCalc
             Dim pChg As Decimal
+            Dim pFixedAdded As Decimal ' Fixed amount included in the charge
             Dim rsSlb As DataRow
             Dim temp As Double
             Dim pNoCashDep As Double
@@ -109,6 +110,7 @@ Partial Public Class bChargeCalcARS
                         ' Fixed is added before the Minimum and Maximum check, so those bounds
                         ' limit the total including Fixed.
                         pChg = pChg + rsSlb("Fixed")
+                        pFixedAdded = rsSlb("Fixed")
 
                         'Check with minimum and Maximum
                         If pChg < rsSlb("Minimum") Then
@@ -139,9 +141,8 @@ Partial Public Class bChargeCalcARS
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FlatCharge") = rsSlb("Flat")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("Fixed") = rsSlb("Fixed")
 
-                ' CalculatedCharges holds the final charge less Fixed, so CalculatedCharges plus
-                ' Fixed equals FinalApplChg.
-                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - rsSlb("Fixed")
+                ' CalculatedCharges holds the final charge less any Fixed added to it.
+                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - pFixedAdded
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MinCharges") = rsSlb("Minimum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MaxCharges") = rsSlb("Maximum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FinalApplChg") = pChg
@@ -174,6 +175,7 @@ Partial Public Class bChargeCalcARS
             'Declaration
             Dim rsSlb As DataRow
             Dim pChg As Decimal  'charges amount
+            Dim pFixedAdded As Decimal ' Fixed amount included in the charge
             Dim temp As Double
 
             Dim pNoCashDep As Double
@@ -234,6 +236,7 @@ Partial Public Class bChargeCalcARS
                         End If
 
                         pChg = pChg + rsSlb("Fixed")
+                        pFixedAdded = rsSlb("Fixed")
 
                         'Check with minimum and Maximum
                         If pChg < rsSlb("Minimum") Then
@@ -262,7 +265,7 @@ Partial Public Class bChargeCalcARS
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FlatCharge") = rsSlb("Flat")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("Fixed") = rsSlb("Fixed")
 
-                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - rsSlb("Fixed")
+                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - pFixedAdded
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MinCharges") = rsSlb("Minimum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MaxCharges") = rsSlb("Maximum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FinalApplChg") = pChg
@@ -292,6 +295,7 @@ Partial Public Class bChargeCalcARS
             'Declaration
             Dim rsSlb As DataRow
             Dim pChg As Decimal  'charges amount
+            Dim pFixedAdded As Decimal ' Fixed amount included in the charge
             Dim temp As Double
 
             Dim pNoCashDep As Double
@@ -336,6 +340,7 @@ Partial Public Class bChargeCalcARS
                         End If
 
                         pChg = pChg + rsSlb("Fixed")
+                        pFixedAdded = rsSlb("Fixed")
 
                         'Check with minimum and Maximum
                         If pChg < rsSlb("Minimum") Then
@@ -364,7 +369,7 @@ Partial Public Class bChargeCalcARS
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FlatCharge") = rsSlb("Flat")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("Fixed") = rsSlb("Fixed")
 
-                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - rsSlb("Fixed")
+                rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pChg - pFixedAdded
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MinCharges") = rsSlb("Minimum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("MaxCharges") = rsSlb("Maximum")
                 rsFinalOutPut.Rows(rsFinalOutPut.Rows.Count - 1).Item("FinalApplChg") = pChg
