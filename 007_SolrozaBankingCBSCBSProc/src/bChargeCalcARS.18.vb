@@ -425,6 +425,7 @@ Partial Public Class bChargeCalcARS
     ''' </summary>
     Private Function FChGForAverageBalance(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False) As Decimal
         Dim mChg As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim dbCharges As dChargeCalc
         Dim mUnits, mEntryCount As Double
         Dim mSlabNo As Short
@@ -492,6 +493,7 @@ Partial Public Class bChargeCalcARS
                     ' With 2 units, BlockCharge 15 and Fixed 5, the charge is 35. A Maximum of 25
                     ' then lowers it to 25. Minimum and Maximum apply only when they are positive.
                     mChg = mChg + pRsSlab.Rows(mSlabNo - 1).Item("Fixed")
+                    mFixedAdded = pRsSlab.Rows(mSlabNo - 1).Item("Fixed")
                     If mChg < pRsSlab.Rows(mSlabNo - 1).Item("Minimum") Then
                         If pRsSlab.Rows(mSlabNo - 1).Item("Minimum") > 0 Then
                             mChg = CDec(pRsSlab.Rows(mSlabNo - 1).Item("Minimum"))
@@ -521,9 +523,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(mLastRow).Item("SlabTo") = pRsSlab.Rows(mSlabNo - 1).Item("SlabTo")
                     .Rows(mLastRow).Item("FlatCharge") = pRsSlab.Rows(mSlabNo - 1).Item("Flat")
                     .Rows(mLastRow).Item("Fixed") = pRsSlab.Rows(mSlabNo - 1).Item("Fixed")
-                    ' Fixed is taken out so CalculatedCharges holds the slab part and FinalApplChg
-                    ' the total.
-                    .Rows(mLastRow).Item("CalculatedCharges") = mChg - pRsSlab.Rows(mSlabNo - 1).Item("Fixed")
+                    ' Any Fixed added is taken out so CalculatedCharges holds the slab part and
+                    ' FinalApplChg the total.
+                    .Rows(mLastRow).Item("CalculatedCharges") = mChg - mFixedAdded
                     .Rows(mLastRow).Item("MinCharges") = pRsSlab.Rows(mSlabNo - 1).Item("Minimum")
                     .Rows(mLastRow).Item("MaxCharges") = pRsSlab.Rows(mSlabNo - 1).Item("Maximum")
                     .Rows(mLastRow).Item("FinalApplChg") = mChg
