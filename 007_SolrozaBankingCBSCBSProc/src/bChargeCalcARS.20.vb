@@ -15,6 +15,7 @@ Partial Public Class bChargeCalcARS
 
     Private Function FChGForChequeDeposit(pAcNo As Double, pAmt As Decimal, pRsSlab As DataTable, pStartDt As Object, pEndDt As Object, pBaseType As Short, Optional pChgBaseType As Object = Nothing, Optional pBrGrade As Integer = 0, Optional pApplAmtType As Integer = 0, Optional pPLAcNo As Double = 0) As Decimal
         Dim pCharge As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim mBaseAmt As Double
         Dim ChgBaseAmt As Double
         Dim intRow As Short
@@ -66,6 +67,7 @@ Partial Public Class bChargeCalcARS
                             pCharge = (mBaseAmt * pRsSlab.Rows(0)("Percentage")) / 100
                         End If
                         pCharge = pCharge + pRsSlab.Rows(0)("Fixed")
+                        mFixedAdded = pRsSlab.Rows(0)("Fixed")
                         ' Minimum and Maximum apply only when above zero, and they apply to the
                         ' total including Fixed.
                         If pCharge < pRsSlab.Rows(0)("Minimum") Then
@@ -103,8 +105,8 @@ Partial Public Class bChargeCalcARS
                     objRow("FlatCharge") = pRsSlab.Rows(0)("Flat")
                     objRow("Fixed") = pRsSlab.Rows(0)("Fixed")
                     ' CalculatedCharges is the final charge after any Minimum or Maximum clamp,
-                    ' less Fixed.
-                    objRow("CalculatedCharges") = pCharge - pRsSlab.Rows(0)("Fixed")
+                    ' less any Fixed added to it.
+                    objRow("CalculatedCharges") = pCharge - mFixedAdded
                     objRow("MinCharges") = pRsSlab.Rows(0)("Minimum")
                     objRow("MaxCharges") = pRsSlab.Rows(0)("Maximum")
                     objRow("FinalApplChg") = pCharge
