@@ -234,6 +234,7 @@ Partial Public Class bChargeCalcARS
 
             Dim mTAmt As Double
             Dim mNoOfTrn As Double
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
             Dim spos As Short
 
             spos = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
@@ -290,6 +291,7 @@ Partial Public Class bChargeCalcARS
                         ' Fixed is added before the bounds, so Minimum and Maximum limit the total
                         ' including Fixed.
                         FChGForCashDepositForAmount = FChGForCashDepositForAmount + dr("Fixed")
+                        mFixedAdded = dr("Fixed")
 
                         ' A Minimum or Maximum of zero means that bound is not applied.
                         If FChGForCashDepositForAmount < dr("Minimum") Then
@@ -326,9 +328,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = dr("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = dr("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = dr("Fixed")
-                    ' CalculatedCharges is the final charge less Fixed, so it reflects any Minimum
-                    ' or Maximum clamp.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = (FChGForCashDepositForAmount - dr("Fixed"))
+                    ' CalculatedCharges is the final charge less any Fixed added to it, so it
+                    ' reflects any Minimum or Maximum clamp.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = (FChGForCashDepositForAmount - mFixedAdded)
                     .Rows(.Rows.Count - 1)("MinCharges") = dr("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = dr("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = FChGForCashDepositForAmount
