@@ -164,6 +164,7 @@ Partial Public Class bChargeCalc
         Dim objCsPattern As bChargesSubPattern
         Dim intDecPlace As Decimal
         Dim dblAmt As Double
+        Dim decFixedAdded As Decimal ' Fixed amount included in the charge
         Dim intRowNo As Integer
         Try
 
@@ -290,7 +291,10 @@ Partial Public Class bChargeCalc
                             FChGForFolioEntryLeaves = (dblAmt * row.Item("Percentage")) / 100
                         End If
                     End If
-                    If dblAmt - intBlock > 0 Then FChGForFolioEntryLeaves = FChGForFolioEntryLeaves + row.Item("Fixed")
+                    If dblAmt - intBlock > 0 Then
+                        FChGForFolioEntryLeaves = FChGForFolioEntryLeaves + row.Item("Fixed")
+                        decFixedAdded = row.Item("Fixed")
+                    End If
                 Else
                     ' For other banks the block count goes through Ceil before it is
                     ' multiplied, and Fixed is always added, even when no block charge
@@ -306,6 +310,7 @@ Partial Public Class bChargeCalc
                         End If
                     End If
                     FChGForFolioEntryLeaves = FChGForFolioEntryLeaves + row.Item("Fixed")
+                    decFixedAdded = row.Item("Fixed")
                 End If
 
                 ' A limit of zero or less means no limit. Minimum is checked first, and
@@ -338,9 +343,8 @@ Partial Public Class bChargeCalc
                     .Rows(intRowNo).Item("SlabFrom") = row.Item("SlabFrom")
                     .Rows(intRowNo).Item("SlabTo") = row.Item("SlabTo")
                     .Rows(intRowNo).Item("FlatCharge") = row.Item("Flat")
-                    ' Fixed is subtracted here even when the flat charge was used, where Fixed
-                    ' was never added.
-                    .Rows(intRowNo).Item("CalculatedCharges") = FChGForFolioEntryLeaves - row.Item("Fixed")
+                    ' Only a Fixed that was added to the charge is subtracted here.
+                    .Rows(intRowNo).Item("CalculatedCharges") = FChGForFolioEntryLeaves - decFixedAdded
                     .Rows(intRowNo).Item("FinalApplChg") = FChGForFolioEntryLeaves
 
                 End With
