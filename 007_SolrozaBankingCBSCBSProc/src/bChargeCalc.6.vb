@@ -21,6 +21,7 @@ Partial Public Class bChargeCalc
             Dim NoOfCashDeposit As Double
             Dim lBlockNo As Double
             Dim mFinalCharges As Decimal
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
             Dim lSlabNo As Short
             Dim rsTempSlab As DataRow
 
@@ -79,6 +80,7 @@ Partial Public Class bChargeCalc
                         ' Continuing the example, 2.5 blocks at BlockCharge 10 give 25, and Fixed
                         ' 5 makes 30. A Minimum of 40 then lifts the charge to 40.
                         mFinalCharges += rsTempSlab.Item("Fixed")
+                        mFixedAdded = rsTempSlab.Item("Fixed")
                         If mFinalCharges < rsTempSlab.Item("Minimum") Then
                             ' A Minimum of zero or less means no floor.
                             If rsTempSlab.Item("Minimum") > 0 Then mFinalCharges = rsTempSlab.Item("Minimum")
@@ -104,8 +106,8 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1).Item("SlabTo") = rsTempSlab.Item("SlabTo")
                     .Rows(.Rows.Count - 1).Item("FlatCharge") = rsTempSlab.Item("Flat")
                     .Rows(.Rows.Count - 1).Item("Fixed") = rsTempSlab.Item("Fixed")
-                    ' CalculatedCharges leaves out Fixed, while FinalApplChg keeps it.
-                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - rsTempSlab.Item("Fixed")
+                    ' CalculatedCharges leaves out any Fixed added, while FinalApplChg keeps it.
+                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - mFixedAdded
                     .Rows(.Rows.Count - 1).Item("MinCharges") = rsTempSlab.Item("Minimum")
                     .Rows(.Rows.Count - 1).Item("MaxCharges") = rsTempSlab.Item("Maximum")
                     .Rows(.Rows.Count - 1).Item("FinalApplChg") = mFinalCharges
@@ -123,6 +125,7 @@ Partial Public Class bChargeCalc
             Dim lNoOfCashWithdrawal As Double
             Dim lBlockNo As Double
             Dim mFinalCharges As Decimal
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
             Dim rsTempSlab As DataRow
             Dim lSlabNo As Short
 
@@ -178,6 +181,7 @@ Partial Public Class bChargeCalc
                             mFinalCharges = lBlockNo * rsTempSlab.Item("Percentage") / 100
                         End If
                         mFinalCharges += rsTempSlab.Item("Fixed")
+                        mFixedAdded = rsTempSlab.Item("Fixed")
                         If mFinalCharges < rsTempSlab.Item("Minimum") Then
                             If rsTempSlab.Item("Minimum") > 0 Then mFinalCharges = rsTempSlab.Item("Minimum")
                         Else
@@ -198,7 +202,7 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1).Item("SlabTo") = rsTempSlab.Item("SlabTo")
                     .Rows(.Rows.Count - 1).Item("FlatCharge") = rsTempSlab.Item("Flat")
                     .Rows(.Rows.Count - 1).Item("Fixed") = rsTempSlab.Item("Fixed")
-                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - rsTempSlab.Item("Fixed")
+                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - mFixedAdded
                     .Rows(.Rows.Count - 1).Item("MinCharges") = rsTempSlab.Item("Minimum")
                     .Rows(.Rows.Count - 1).Item("MaxCharges") = rsTempSlab.Item("Maximum")
                     .Rows(.Rows.Count - 1).Item("FinalApplChg") = mFinalCharges
@@ -219,6 +223,7 @@ Partial Public Class bChargeCalc
             Dim lNoOfCashWithdrawal As Double
             Dim lBlockNo As Double
             Dim mFinalCharges As Decimal
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
             Dim rsTempSlab As DataRow
             Dim lSlabNo As Short
             'Find total Withdrawal amount in given Date Range
@@ -256,6 +261,7 @@ Partial Public Class bChargeCalc
                             mFinalCharges = lBlockNo * rsTempSlab.Item("Percentage") / 100
                         End If
                         mFinalCharges += rsTempSlab.Item("Fixed")
+                        mFixedAdded = rsTempSlab.Item("Fixed")
                         If mFinalCharges < rsTempSlab.Item("Minimum") Then
                             If rsTempSlab.Item("Minimum") > 0 Then mFinalCharges = rsTempSlab.Item("Minimum")
                         Else
@@ -275,7 +281,7 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1).Item("SlabTo") = rsTempSlab.Item("SlabTo")
                     .Rows(.Rows.Count - 1).Item("FlatCharge") = rsTempSlab.Item("Flat")
                     .Rows(.Rows.Count - 1).Item("Fixed") = rsTempSlab.Item("Fixed")
-                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - rsTempSlab.Item("Fixed")
+                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = mFinalCharges - mFixedAdded
                     .Rows(.Rows.Count - 1).Item("MinCharges") = rsTempSlab.Item("Minimum")
                     .Rows(.Rows.Count - 1).Item("MaxCharges") = rsTempSlab.Item("Maximum")
                     .Rows(.Rows.Count - 1).Item("FinalApplChg") = mFinalCharges
