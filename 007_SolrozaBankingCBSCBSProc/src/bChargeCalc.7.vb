@@ -14,6 +14,7 @@ Partial Public Class bChargeCalc
     Private Function FChGForDaysBelowMinBal(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing) As Decimal
         Dim rsSlab As DataRow
         Dim mCalculatedChg As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim mChargeBase As Double
         Dim mTempChargeBase As Double
         Dim mSlabNo As Short
@@ -104,6 +105,7 @@ CheckTrnChargeExists:
                         ' Fixed is added before clamping, so the Minimum and Maximum limits
                         ' include it.
                         mCalculatedChg = mCalculatedChg + rsSlab.Item("Fixed")
+                        mFixedAdded = rsSlab.Item("Fixed")
 
                         ' A Minimum or Maximum of 0 or less means no limit. Maximum is checked
                         ' only when the charge is not below Minimum.
@@ -133,9 +135,9 @@ CheckTrnChargeExists:
                     .Rows(.Rows.Count - 1)("SlabTo") = rsSlab.Item("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = rsSlab.Item("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = rsSlab.Item("Fixed")
-                    ' This value excludes Fixed. For example, a final charge of 120 with Fixed
-                    ' 20 is recorded as 100.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = mCalculatedChg - rsSlab.Item("Fixed")
+                    ' This value excludes any Fixed added. For example, a final charge of 120
+                    ' with Fixed 20 added is recorded as 100.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = mCalculatedChg - mFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = rsSlab.Item("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = rsSlab.Item("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = mCalculatedChg
@@ -153,6 +155,7 @@ CheckTrnChargeExists:
 
     Private Function FChGForMthsBelowMinBal(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False, Optional ByVal pPerMonthChgReq As Boolean = False) As Decimal
         Dim mCalculatedChg As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim mChargeBase As Double
         Dim mTempChargeBase As Double
 
@@ -257,6 +260,7 @@ CheckTrnChargeExists:
                             End If
 
                             mCalculatedChg = mCalculatedChg + rsSlab.Item("Fixed")
+                            mFixedAdded = rsSlab.Item("Fixed")
 
                             If mCalculatedChg < rsSlab.Item("Minimum") Then
                                 If rsSlab.Item("Minimum") > 0 Then
@@ -288,7 +292,7 @@ CheckTrnChargeExists:
                         .Rows(.Rows.Count - 1)("SlabTo") = rsSlab.Item("SlabTo")
                         .Rows(.Rows.Count - 1)("FlatCharge") = rsSlab.Item("Flat")
                         .Rows(.Rows.Count - 1)("Fixed") = rsSlab.Item("Fixed")
-                        .Rows(.Rows.Count - 1)("CalculatedCharges") = mCalculatedChg - rsSlab.Item("Fixed")
+                        .Rows(.Rows.Count - 1)("CalculatedCharges") = mCalculatedChg - mFixedAdded
                         .Rows(.Rows.Count - 1)("MinCharges") = rsSlab.Item("Minimum")
                         .Rows(.Rows.Count - 1)("MaxCharges") = rsSlab.Item("Maximum")
                         .Rows(.Rows.Count - 1)("FinalApplChg") = mCalculatedChg
@@ -301,7 +305,7 @@ CheckTrnChargeExists:
                         .Rows(0)("SlabTo") = rsSlab.Item("SlabTo")
                         .Rows(0)("FlatCharge") = rsSlab.Item("Flat")
                         .Rows(0)("Fixed") = rsSlab.Item("Fixed")
-                        .Rows(0)("CalculatedCharges") = mCalculatedChg - rsSlab.Item("Fixed")
+                        .Rows(0)("CalculatedCharges") = mCalculatedChg - mFixedAdded
                         .Rows(0)("MinCharges") = rsSlab.Item("Minimum")
                         .Rows(0)("MaxCharges") = rsSlab.Item("Maximum")
                         .Rows(0)("FinalApplChg") = mCalculatedChg
