@@ -15,6 +15,7 @@ Partial Public Class bChargeCalc
     Private Function FChGForLimit(ByVal pAcNo As Double, ByVal pBranchCode As Integer, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForLimitExpire As Boolean = False) As Decimal
         Const cModuleName As String = "FChGForLimit"
         Dim lAmt As Decimal
+        Dim lFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lQtyAmt As Double
         Dim lLmtExpSeq As Short
         Dim lChgBaseType As Decimal
@@ -85,6 +86,7 @@ Partial Public Class bChargeCalc
                             lAmt = lQtyAmt * pRsSlab.Rows(lLmtExpSeq - 1)("Percentage") / 100
                         End If
                         lAmt = lAmt + pRsSlab.Rows(lLmtExpSeq - 1)("Fixed")
+                        lFixedAdded = pRsSlab.Rows(lLmtExpSeq - 1)("Fixed")
                         ' A Minimum or Maximum of zero or less means no bound on that side.
                         If lAmt < pRsSlab.Rows(lLmtExpSeq - 1)("Minimum") Then
                             If pRsSlab.Rows(lLmtExpSeq - 1)("Minimum") > 0 Then
@@ -111,9 +113,8 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1)("SlabTo") = pRsSlab.Rows(lLmtExpSeq - 1)("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = pRsSlab.Rows(lLmtExpSeq - 1)("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = pRsSlab.Rows(lLmtExpSeq - 1)("Fixed")
-                    ' CalculatedCharges is the final charge less Fixed, so CalculatedCharges plus
-                    ' Fixed equals FinalApplChg.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - pRsSlab.Rows(lLmtExpSeq - 1)("Fixed")
+                    ' CalculatedCharges is the final charge less any Fixed added to it.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - lFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = pRsSlab.Rows(lLmtExpSeq - 1)("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = pRsSlab.Rows(lLmtExpSeq - 1)("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lAmt
@@ -133,6 +134,7 @@ Partial Public Class bChargeCalc
         Dim llngLmtExpSeq As Short
         Dim lRowCol As System.Data.DataRow
         Dim lAmt As Decimal
+        Dim lFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lQtyAmt As Double
         Dim lChgBaseType As Decimal
 
@@ -177,6 +179,7 @@ Partial Public Class bChargeCalc
                             lAmt = lQtyAmt * lRowCol("Percentage") / 100
                         End If
                         lAmt = lAmt + lRowCol("Fixed")
+                        lFixedAdded = lRowCol("Fixed")
                         If lAmt < lRowCol("Minimum") Then
                             If lRowCol("Minimum") > 0 Then
                                 lAmt = lRowCol("Minimum")
@@ -198,7 +201,7 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1)("SlabTo") = lRowCol("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = lRowCol("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = lRowCol("Fixed")
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - lRowCol("Fixed")
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - lFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = lRowCol("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = lRowCol("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lAmt
@@ -218,6 +221,7 @@ Partial Public Class bChargeCalc
         Const cModuleName As String = "FChGForTransAmount"
         Dim llngLmtExpSeq As Short
         Dim lAmt As Decimal
+        Dim lFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lQtyAmt As Double
         Dim lcolRow As DataRow
         Dim lChgBaseType As Double
@@ -262,6 +266,7 @@ Partial Public Class bChargeCalc
                             lAmt = lQtyAmt * lcolRow("Percentage") / 100
                         End If
                         lAmt = lAmt + lcolRow("Fixed")
+                        lFixedAdded = lcolRow("Fixed")
                         If lAmt < lcolRow("Minimum") Then
                             If lcolRow("Minimum") > 0 Then
                                 lAmt = lcolRow("Minimum")
@@ -283,7 +288,7 @@ Partial Public Class bChargeCalc
                     .Rows(.Rows.Count - 1)("SlabTo") = lcolRow("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = lcolRow("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = lcolRow("Fixed")
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - lcolRow("Fixed")
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lAmt - lFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = lcolRow("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = lcolRow("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lAmt
