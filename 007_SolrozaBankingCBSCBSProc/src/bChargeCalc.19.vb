@@ -362,6 +362,7 @@ Partial Public Class bChargeCalc
     ''' </summary>
     Private Function FChGForAverageBalance(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Int16, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False) As Decimal
         Dim objChargeCalc As dChargeCalc, nrofdaysInMonth As Double, no_of_blocks As Double, k As Int16, cntr As Integer
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             objChargeCalc = New dChargeCalc
             If IsNothing(pChgBaseType) Then
@@ -421,6 +422,7 @@ Partial Public Class bChargeCalc
                     ' positive. Example: 2 blocks at 15 plus Fixed 5 is 35, and a Minimum of
                     ' 50 makes it 50.
                     FChGForAverageBalance = FChGForAverageBalance + pRsSlab.Rows.Item(k - 1)("Fixed")
+                    mFixedAdded = pRsSlab.Rows.Item(k - 1)("Fixed")
                     If FChGForAverageBalance < pRsSlab.Rows(k - 1)("Minimum") Then
                         If pRsSlab.Rows.Item(k - 1)("Minimum") > 0 Then
                             FChGForAverageBalance = pRsSlab.Rows.Item(k - 1)("Minimum")
@@ -445,8 +447,8 @@ Partial Public Class bChargeCalc
                     .Rows(cntr)("SlabTo") = pRsSlab.Rows.Item(k - 1)("SlabTo")
                     .Rows(cntr)("FlatCharge") = pRsSlab.Rows.Item(k - 1)("Flat")
                     .Rows(cntr)("Fixed") = pRsSlab.Rows.Item(k - 1)("Fixed")
-                    ' CalculatedCharges leaves out Fixed, while FinalApplChg includes it.
-                    .Rows(cntr)("CalculatedCharges") = FChGForAverageBalance - pRsSlab.Rows(k - 1)("Fixed")
+                    ' CalculatedCharges leaves out any Fixed added, while FinalApplChg includes it.
+                    .Rows(cntr)("CalculatedCharges") = FChGForAverageBalance - mFixedAdded
                     .Rows(cntr)("MinCharges") = pRsSlab.Rows(k - 1)("Minimum")
                     .Rows(cntr)("MaxCharges") = pRsSlab.Rows(k - 1)("Maximum")
                     .Rows(cntr)("FinalApplChg") = FChGForAverageBalance
