@@ -26,6 +26,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             Dim mBlockNo As Double, mTotalUnit As Double
             Dim mApplicableSlab As Short
             Dim mCalcGName As Decimal
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
             Dim rsFinalOutPutCol As DataRow
 
             mData = New dChargeCalc
@@ -90,6 +91,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
                         'Revised Service Charge (as Discussed in meeting on 20-mar-2012)
                         mCalcGName = mCalcGName + pRsSlab.Rows(0).Item("Fixed")
+                        mFixedAdded = pRsSlab.Rows(0).Item("Fixed")
 
                         'If charge applied then Apply minimum value on final charge amount
                         'Apply Maximum value on final charge amount
@@ -107,7 +109,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             End If
 
             ' rsFinalOutPut must already exist with these columns. CalculatedCharges is stored
-            ' without Fixed, and FinalApplChg holds the charged amount.
+            ' without any Fixed added, and FinalApplChg holds the charged amount.
             If IsCalForPeriodical = 1 Then
                 'Print List
                 PrintList(pAcNo, mvarAcName, mvarOpDt, mTotalUnit, pAmt, pRsSlab.Rows(0).Item("Fixed"), pRsSlab.Rows(0).Item("Flat"), mCalcGName, pRsSlab.Rows(0).Item("PatternNo"), pRsSlab.Rows(0).Item("SubPatternNo"), pRsSlab.Rows(0).Item("Minimum"), pRsSlab.Rows(0).Item("Maximum"))
@@ -128,7 +130,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                 rsFinalOutPutCol("SlabTo") = pRsSlab.Rows(0).Item("SlabTo")
                 rsFinalOutPutCol("FlatCharge") = pRsSlab.Rows(0).Item("Flat")
                 rsFinalOutPutCol("Fixed") = pRsSlab.Rows(0).Item("Fixed")
-                rsFinalOutPutCol("CalculatedCharges") = mCalcGName - pRsSlab.Rows(0).Item("Fixed")
+                rsFinalOutPutCol("CalculatedCharges") = mCalcGName - mFixedAdded
                 rsFinalOutPutCol("MinCharges") = pRsSlab.Rows(0).Item("Minimum")
                 rsFinalOutPutCol("MaxCharges") = pRsSlab.Rows(0).Item("Maximum")
                 rsFinalOutPutCol("FinalApplChg") = mCalcGName
