@@ -247,6 +247,7 @@ ExitProc:
     Optional ByVal pChgBaseType As Object = Nothing) As Decimal
 
         Dim pCalcCharge As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim rowDscr As DataRow
         Dim mCalcOnAmt As Double
         Dim mPeriodicAmt As Double
@@ -299,6 +300,7 @@ ExitProc:
                     ' Fixed is added before the limits, so Minimum and Maximum bound the total. A
                     ' limit of zero or less is not applied.
                     pCalcCharge = pCalcCharge + rowDscr("Fixed")
+                    mFixedAdded = rowDscr("Fixed")
                     If pCalcCharge < rowDscr("Minimum") Then
                         If rowDscr("Minimum") > 0 Then pCalcCharge = rowDscr("Minimum")
                     ElseIf pCalcCharge > rowDscr("Maximum") Then
@@ -321,9 +323,9 @@ ExitProc:
                     .Rows(rsFinalOutPut.Rows.Count - 1).Item("FlatCharge") = rowDscr("Flat")
                     .Rows(rsFinalOutPut.Rows.Count - 1).Item("Fixed") = rowDscr("Fixed")
 
-                    ' CalculatedCharges leaves out Fixed, while FinalApplChg holds the full
-                    ' charge.
-                    .Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pCalcCharge - rowDscr("Fixed")
+                    ' CalculatedCharges leaves out any Fixed added, while FinalApplChg holds the
+                    ' full charge.
+                    .Rows(rsFinalOutPut.Rows.Count - 1).Item("CalculatedCharges") = pCalcCharge - mFixedAdded
                     .Rows(rsFinalOutPut.Rows.Count - 1).Item("MinCharges") = rowDscr("Minimum")
                     .Rows(rsFinalOutPut.Rows.Count - 1).Item("MaxCharges") = rowDscr("Maximum")
                     .Rows(rsFinalOutPut.Rows.Count - 1).Item("FinalApplChg") = CDec(pCalcCharge)
