@@ -10,6 +10,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
     Private Function FChGForInterBranchTrnChg(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False) As Decimal
         Dim mChg As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Dim mBaseAmt As Double
         Dim lBaseType As Double
         Dim lSlabIndex As Short
@@ -45,6 +46,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     ' Fixed is added before the Minimum and Maximum limits are applied, so those
                     ' limits bound the block charge plus Fixed together.
                     mChg = mChg + pRsSlab.Rows(lSlabIndex - 1).Item("Fixed")
+                    mFixedAdded = pRsSlab.Rows(lSlabIndex - 1).Item("Fixed")
 
                     ' A Minimum or Maximum of zero or less means that limit is not applied.
                     If mChg < pRsSlab.Rows(lSlabIndex - 1).Item("Minimum") Then
@@ -81,9 +83,9 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     .Rows(mCnt).Item("SlabTo") = lRptRow.Item("SlabTo")
                     .Rows(mCnt).Item("FlatCharge") = lRptRow.Item("Flat")
                     .Rows(mCnt).Item("Fixed") = lRptRow.Item("Fixed")
-                    ' The reported calculated charge leaves out the Fixed part, while FinalApplChg
-                    ' includes it.
-                    .Rows(mCnt).Item("CalculatedCharges") = mChg - lRptRow.Item("Fixed")
+                    ' The reported calculated charge leaves out any Fixed added, while
+                    ' FinalApplChg includes it.
+                    .Rows(mCnt).Item("CalculatedCharges") = mChg - mFixedAdded
                     .Rows(mCnt).Item("MinCharges") = lRptRow.Item("Minimum")
                     .Rows(mCnt).Item("MaxCharges") = lRptRow.Item("Maximum")
                     .Rows(mCnt).Item("FinalApplChg") = mChg
@@ -105,6 +107,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
         Dim mTmpChg As Decimal
         Dim lSlabRow As DataRow
         Dim mChg As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amounts included in the charge
         Dim mCnt As Integer
         Dim lChkMinBal As Decimal
         Dim lBaseType As Double
@@ -185,6 +188,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                                 mTmpChg = (mBaseAmt * lSlabRow.Item("Percentage")) / 100
                             End If
                             mTmpChg = mTmpChg + lSlabRow.Item("Fixed")
+                            mFixedAdded = mFixedAdded + lSlabRow.Item("Fixed")
                             If mTmpChg < lSlabRow.Item("Minimum") Then
                                 If lSlabRow.Item("Minimum") > 0 Then
                                     mTmpChg = lSlabRow.Item("Minimum")
@@ -229,7 +233,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     .Rows(mCnt).Item("SlabTo") = lSlabRow.Item("SlabTo")
                     .Rows(mCnt).Item("FlatCharge") = lSlabRow.Item("Flat")
                     .Rows(mCnt).Item("Fixed") = lSlabRow.Item("Fixed")
-                    .Rows(mCnt).Item("CalculatedCharges") = mChg - lSlabRow.Item("Fixed")
+                    .Rows(mCnt).Item("CalculatedCharges") = mChg - mFixedAdded
                     .Rows(mCnt).Item("MinCharges") = lSlabRow.Item("Minimum")
                     .Rows(mCnt).Item("MaxCharges") = lSlabRow.Item("Maximum")
                     .Rows(mCnt).Item("FinalApplChg") = mChg
