@@ -93,6 +93,7 @@ Partial Public Class bChargeCalc
         Dim mTotalAmount As Double = 0
         Dim mFinalAmount As Double
         Dim mTotalCharges As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             mTotalAmount = CDbl(pSlabrange)
             Dim RetVal As Short
@@ -133,6 +134,7 @@ Partial Public Class bChargeCalc
                         End If
                     End If
                     mTotalCharges = mTotalCharges + rsSlab.Item("Fixed")
+                    mFixedAdded = rsSlab.Item("Fixed")
                     If mTotalCharges < rsSlab.Item("Minimum") Then
                         If rsSlab.Item("Minimum") > 0 Then
                             mTotalCharges = rsSlab.Item("Minimum")
@@ -156,9 +158,9 @@ Partial Public Class bChargeCalc
                     .Rows.Item(.Rows.Count - 1).Item("SlabTo") = rsSlab.Item("SlabTo")
                     .Rows.Item(.Rows.Count - 1).Item("FlatCharge") = rsSlab.Item("Flat")
                     .Rows.Item(.Rows.Count - 1).Item("Fixed") = rsSlab.Item("Fixed")
-                    ' CalculatedCharges is the final charge less Fixed, taken after Minimum or
-                    ' Maximum has been applied.
-                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - rsSlab.Item("Fixed"))
+                    ' CalculatedCharges is the final charge less any Fixed added, taken after
+                    ' Minimum or Maximum has been applied.
+                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - mFixedAdded)
                     .Rows.Item(.Rows.Count - 1).Item("MinCharges") = rsSlab.Item("Minimum")
                     .Rows.Item(.Rows.Count - 1).Item("MaxCharges") = rsSlab.Item("Maximum")
                     .Rows.Item(.Rows.Count - 1).Item("FinalApplChg") = mTotalCharges
@@ -179,6 +181,7 @@ Partial Public Class bChargeCalc
         Dim mTotalAmount As Double = 0
         Dim mFinalAmount As Double
         Dim mTotalCharges As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             Dim RetVal As Short
             RetVal = fFindSlabOnAmt(pInOpPrd, pEndDt, pRsSlab, True)
@@ -212,6 +215,7 @@ Partial Public Class bChargeCalc
                         End If
                     End If
                     mTotalCharges = mTotalCharges + rsSlab.Item("Fixed")
+                    mFixedAdded = rsSlab.Item("Fixed")
                     If mTotalCharges < rsSlab.Item("Minimum") Then
                         If rsSlab.Item("Minimum") > 0 Then
                             mTotalCharges = rsSlab.Item("Minimum")
@@ -235,7 +239,7 @@ Partial Public Class bChargeCalc
                     .Rows.Item(.Rows.Count - 1).Item("SlabTo") = rsSlab.Item("SlabTo")
                     .Rows.Item(.Rows.Count - 1).Item("FlatCharge") = rsSlab.Item("Flat")
                     .Rows.Item(.Rows.Count - 1).Item("Fixed") = rsSlab.Item("Fixed")
-                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - rsSlab.Item("Fixed"))
+                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - mFixedAdded)
                     .Rows.Item(.Rows.Count - 1).Item("MinCharges") = rsSlab.Item("Minimum")
                     .Rows.Item(.Rows.Count - 1).Item("MaxCharges") = rsSlab.Item("Maximum")
                     .Rows.Item(.Rows.Count - 1).Item("FinalApplChg") = mTotalCharges
