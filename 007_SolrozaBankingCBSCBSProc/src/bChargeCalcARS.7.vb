@@ -17,6 +17,7 @@ Partial Public Class bChargeCalcARS
         Dim lrsTemp As DataRow
         Dim lsngSlabID As Short 'Found slabid
         Dim lvnChargeCalc As Decimal
+        Dim lvnFixedAdded As Decimal ' Fixed amount included in the charge
         Dim objChangeCal As dChargeCalc
         Dim dresult As DataTable
         Dim lvnClearBal As Decimal
@@ -92,6 +93,7 @@ Partial Public Class bChargeCalcARS
                             lvnChargeCalc = (lvngvnNoOfMthBelowBal1 * lrsTemp("Percentage")) / 100
                         End If
                         lvnChargeCalc = lvnChargeCalc + lrsTemp("Fixed")
+                        lvnFixedAdded = lrsTemp("Fixed")
                         ' Bounds apply after Fixed is added, and a zero Minimum or Maximum means
                         ' no bound. Example: 30 plus Fixed 10 with Minimum 50 gives 50.
                         If lvnChargeCalc < lrsTemp("Minimum") Then
@@ -114,9 +116,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = lrsTemp("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = lrsTemp("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = lrsTemp("Fixed")
-                    ' CalculatedCharges is the final charge less Fixed, so it includes any Minimum
-                    ' or Maximum adjustment. A final 50 with Fixed 10 records 40.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvnChargeCalc - lrsTemp("Fixed")
+                    ' CalculatedCharges is the final charge less any Fixed added, so it includes
+                    ' any Minimum or Maximum adjustment. A final 50 with Fixed 10 added records 40.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvnChargeCalc - lvnFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = lrsTemp("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = lrsTemp("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lvnChargeCalc
@@ -141,6 +143,7 @@ Partial Public Class bChargeCalcARS
     Private Function FChGForMthsBelowMinBal(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False, Optional ByVal pPerMonthChgReq As Boolean = False, Optional ByVal mwithBalLimit As Decimal = 0, Optional ByVal mMonthminBal As Decimal = 0, Optional ByVal vnClearBal As Decimal = 0) As Decimal 'Function to calculate charge for Months below min balance. 
         Dim lvngvnNoOfMthBelowBal As Double 'Represents the no of days for which minbal is not maintained
         Dim lvngvnNoOfMthBelowBal1 As Double
+        Dim lvnFixedAdded As Decimal ' Fixed amount included in the charge
 
 
         Dim lrsTemp As DataRow
@@ -225,6 +228,7 @@ Partial Public Class bChargeCalcARS
                             FChGForMthsBelowMinBal = (lvngvnNoOfMthBelowBal1 * lrsTemp("Percentage")) / 100
                         End If
                         FChGForMthsBelowMinBal = FChGForMthsBelowMinBal + lrsTemp("Fixed")
+                        lvnFixedAdded = lrsTemp("Fixed")
                         If FChGForMthsBelowMinBal < lrsTemp("Minimum") Then
                             If lrsTemp("Minimum") > 0 Then FChGForMthsBelowMinBal = lrsTemp("Minimum")
                         ElseIf FChGForMthsBelowMinBal > lrsTemp("Maximum") Then
@@ -250,7 +254,7 @@ Partial Public Class bChargeCalcARS
                     .Rows(llngRowId)("SlabTo") = lrsTemp("SlabTo")
                     .Rows(llngRowId)("FlatCharge") = lrsTemp("Flat")
                     .Rows(llngRowId)("Fixed") = lrsTemp("Fixed")
-                    .Rows(llngRowId)("CalculatedCharges") = FChGForMthsBelowMinBal - lrsTemp("Fixed")
+                    .Rows(llngRowId)("CalculatedCharges") = FChGForMthsBelowMinBal - lvnFixedAdded
                     .Rows(llngRowId)("MinCharges") = lrsTemp("Minimum")
                     .Rows(llngRowId)("MaxCharges") = lrsTemp("Maximum")
                     .Rows(llngRowId)("FinalApplChg") = FChGForMthsBelowMinBal
