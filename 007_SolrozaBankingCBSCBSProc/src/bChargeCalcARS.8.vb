@@ -34,6 +34,7 @@ Partial Public Class bChargeCalcARS
 
         Dim lvarSlabLevel As Short
         Dim lvarChg As Decimal
+        Dim lvarFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lvarSlabCondition As Short
         Dim lvarChgBase As Double
         Dim lvarChgBaseType As Decimal '14/01/2013
@@ -141,6 +142,7 @@ Partial Public Class bChargeCalcARS
                         ' Fixed is added before the clamp, so Minimum and Maximum bound the total
                         ' including Fixed.
                         lvarChg = lvarChg + pRsSlab.Rows(lvarSlabLevel - 1)("Fixed")
+                        lvarFixedAdded = pRsSlab.Rows(lvarSlabLevel - 1)("Fixed")
                         ' Minimum and Maximum take effect only when above zero, so 0 means no
                         ' floor or no cap. A calculated 80 with Minimum 100 becomes 100.
                         If lvarChg < pRsSlab.Rows(lvarSlabLevel - 1)("Minimum") Then
@@ -178,10 +180,10 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = pRsSlab.Rows(lvarSlabLevel - 1)("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = pRsSlab.Rows(lvarSlabLevel - 1)("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = pRsSlab.Rows(lvarSlabLevel - 1)("Fixed")
-                    ' This column is the final charge minus Fixed, taken after the Minimum/Maximum
-                    ' clamp. With a calculated 50, Fixed 10 and Maximum 40, FinalApplChg is 40 and
-                    ' CalculatedCharges is 30.
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - pRsSlab.Rows(lvarSlabLevel - 1)("Fixed")
+                    ' This column is the final charge minus any Fixed added, taken after the
+                    ' Minimum/Maximum clamp. With a calculated 50, Fixed 10 and Maximum 40,
+                    ' FinalApplChg is 40 and CalculatedCharges is 30.
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - lvarFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = pRsSlab.Rows(lvarSlabLevel - 1)("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = pRsSlab.Rows(lvarSlabLevel - 1)("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lvarChg
@@ -214,6 +216,7 @@ Partial Public Class bChargeCalcARS
         Dim lvarSlabLevel As Short
         Dim lvarRsSlab As DataRow
         Dim lvarChg As Decimal
+        Dim lvarFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lvarChgBase As Double
         Dim lvarChgBaseType As Decimal '14/01/2013
         Try
@@ -293,6 +296,7 @@ Partial Public Class bChargeCalcARS
 
                         'add fixed charge
                         lvarChg = lvarChg + lvarRsSlab("Fixed")
+                        lvarFixedAdded = lvarRsSlab("Fixed")
 
 
                         'checking for minimum charges
@@ -327,7 +331,7 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = lvarRsSlab("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = lvarRsSlab("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = lvarRsSlab("Fixed")
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - lvarRsSlab("Fixed")
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - lvarFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = lvarRsSlab("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = lvarRsSlab("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lvarChg
@@ -358,6 +362,7 @@ Partial Public Class bChargeCalcARS
         Dim lvarSlabLevel As Short
         Dim lvarRsSlab As DataRow
         Dim lvarChg As Decimal
+        Dim lvarFixedAdded As Decimal ' Fixed amount included in the charge
         Dim lvarChgBase As Double
         Dim lvarNoOfCashWthDrl As Double
 
@@ -438,6 +443,7 @@ Partial Public Class bChargeCalcARS
 
                         'add fixed charge
                         lvarChg = lvarChg + lvarRsSlab("Fixed")
+                        lvarFixedAdded = lvarRsSlab("Fixed")
 
 
                         'checking for minimum charges
@@ -474,7 +480,7 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1)("SlabTo") = lvarRsSlab("SlabTo")
                     .Rows(.Rows.Count - 1)("FlatCharge") = lvarRsSlab("Flat")
                     .Rows(.Rows.Count - 1)("Fixed") = lvarRsSlab("Fixed")
-                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - lvarRsSlab("Fixed")
+                    .Rows(.Rows.Count - 1)("CalculatedCharges") = lvarChg - lvarFixedAdded
                     .Rows(.Rows.Count - 1)("MinCharges") = lvarRsSlab("Minimum")
                     .Rows(.Rows.Count - 1)("MaxCharges") = lvarRsSlab("Maximum")
                     .Rows(.Rows.Count - 1)("FinalApplChg") = lvarChg
