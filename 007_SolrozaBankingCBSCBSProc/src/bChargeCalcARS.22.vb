@@ -332,6 +332,7 @@ Partial Public Class bChargeCalcARS
         Dim pDaysCount As Double
         Dim pSlabNo As Short
         Dim pBlock As Integer
+        Dim pFixedAdded As Decimal ' Fixed amount included in the charge
 
         Try
             pSlabNo = fFindSlabOnAmtNew(pAmt, pEndDt, pRsSlab, True)
@@ -380,6 +381,7 @@ Partial Public Class bChargeCalcARS
                     ' Fixed is added before clamping. For example, 150 plus 10 gives 160, and a
                     ' Maximum of 100 then cuts it to 100.
                     FChGForAmountBalance = FChGForAmountBalance + pRsSlab.Rows(pSlabNo - 1)("Fixed")
+                    pFixedAdded = pRsSlab.Rows(pSlabNo - 1)("Fixed")
                     ' Minimum and Maximum bind only when they are positive; zero means no bound.
                     If FChGForAmountBalance < pRsSlab.Rows(pSlabNo - 1)("Minimum") Then
                         If pRsSlab.Rows(pSlabNo - 1)("Minimum") > 0 Then
@@ -405,7 +407,7 @@ Partial Public Class bChargeCalcARS
                 pBlock = rsFinalOutPut.Rows.Count - 1
                 With rsFinalOutPut
                     ' The slab columns are copied from the matched slab. CalculatedCharges
-                    ' subtracts that row's Fixed value.
+                    ' subtracts any Fixed value added to the charge.
                     If pSlabNo <> -1 Then
                         .Rows(pBlock)("EffFrom") = pRsSlab.Rows(pSlabNo - 1)("EffFrom")
                         .Rows(pBlock)("EffTo") = pRsSlab.Rows(pSlabNo - 1)("EffTo")
@@ -413,7 +415,7 @@ Partial Public Class bChargeCalcARS
                         .Rows(pBlock)("SlabTo") = pRsSlab.Rows(pSlabNo - 1)("SlabTo")
                         .Rows(pBlock)("FlatCharge") = pRsSlab.Rows(pSlabNo - 1)("Flat")
                         .Rows(pBlock)("Fixed") = pRsSlab.Rows(pSlabNo - 1)("Fixed")
-                        .Rows(pBlock)("CalculatedCharges") = FChGForAmountBalance - pRsSlab.Rows(pSlabNo - 1)("Fixed")
+                        .Rows(pBlock)("CalculatedCharges") = FChGForAmountBalance - pFixedAdded
                         .Rows(pBlock)("MinCharges") = pRsSlab.Rows(pSlabNo - 1)("Minimum")
                         .Rows(pBlock)("MaxCharges") = pRsSlab.Rows(pSlabNo - 1)("Maximum")
                     Else
