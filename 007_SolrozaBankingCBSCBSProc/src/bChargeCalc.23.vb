@@ -299,6 +299,7 @@ NoRec:
         Try
             Dim IntChg As Decimal, mNoDays As Double, mAmt As Double
             Dim mvarSlab As Short
+            Dim mFixedAdded As Decimal ' Fixed amount included in the charge
 
             mvarSlab = fFindSlabOnAmtNew(pAmt, pEndDt, pRsSlab)
             If mvarSlab <> -1 Then
@@ -339,6 +340,7 @@ NoRec:
                     ' positive, and only one of them can apply. For example, 40 + 10 = 50, which
                     ' is raised to a Minimum of 100; 90 is cut to a Maximum of 80.
                     IntChg = IntChg + pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
+                    mFixedAdded = pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
                     If IntChg < pRsSlab.Rows(mvarSlab - 1).Item("Minimum") Then
                         If pRsSlab.Rows(mvarSlab - 1)("Minimum") > 0 Then
                             IntChg = pRsSlab.Rows(mvarSlab - 1).Item("Minimum")
@@ -370,9 +372,9 @@ NoRec:
                         .Rows(mRec)("SlabTo") = pRsSlab.Rows(mvarSlab - 1).Item("SlabTo")
                         .Rows(mRec)("FlatCharge") = pRsSlab.Rows(mvarSlab - 1).Item("Flat")
                         .Rows(mRec)("Fixed") = pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
-                        ' Fixed is excluded here. For example, a final charge of 150 with Fixed 10
-                        ' shows 140.
-                        .Rows(mRec)("CalculatedCharges") = IntChg - pRsSlab.Rows(mvarSlab - 1).Item("Fixed")
+                        ' Any Fixed added is excluded here. For example, a final charge of 150 with
+                        ' Fixed 10 added shows 140.
+                        .Rows(mRec)("CalculatedCharges") = IntChg - mFixedAdded
                         .Rows(mRec)("MinCharges") = pRsSlab.Rows(mvarSlab - 1).Item("Minimum")
                         .Rows(mRec)("MaxCharges") = pRsSlab.Rows(mvarSlab - 1).Item("Maximum")
                     Else
