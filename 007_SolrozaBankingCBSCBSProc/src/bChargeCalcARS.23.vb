@@ -28,6 +28,7 @@ Partial Public Class bChargeCalcARS
 		Try
                Dim lAmt, lChg As Double
 			Dim lSlabFound As Short
+			Dim lFixedAdded As Decimal ' Fixed amount included in the charge
 			Dim I As Integer = 0
 
 			' The slab index is 1-based, so rows are read at lSlabFound - 1; -1 means no slab
@@ -54,6 +55,7 @@ Partial Public Class bChargeCalcARS
                            End If
                        End If
                        FChGForInterBranchTrnChg = FChGForInterBranchTrnChg + pRsSlab.Rows(lSlabFound - 1).Item("Fixed")
+                       lFixedAdded = pRsSlab.Rows(lSlabFound - 1).Item("Fixed")
                        ' A Minimum or Maximum of 0 sets no limit. A charge raised to the minimum
                        ' is not checked again against the maximum.
                        If FChGForInterBranchTrnChg < pRsSlab.Rows(lSlabFound - 1).Item("Minimum") Then
@@ -85,8 +87,8 @@ Partial Public Class bChargeCalcARS
                        .Rows(I).Item("SlabTo") = lRptRow.Item("SlabTo")
                        .Rows(I).Item("FlatCharge") = lRptRow.Item("Flat")
                        .Rows(I).Item("Fixed") = lRptRow.Item("Fixed")
-                       ' The calculated part is the final charge without the Fixed amount.
-                       .Rows(I).Item("CalculatedCharges") = FChGForInterBranchTrnChg - lRptRow.Item("Fixed")
+                       ' The calculated part is the final charge without any Fixed amount added.
+                       .Rows(I).Item("CalculatedCharges") = FChGForInterBranchTrnChg - lFixedAdded
                        .Rows(I).Item("MinCharges") = lRptRow.Item("Minimum")
                        .Rows(I).Item("MaxCharges") = lRptRow.Item("Maximum")
                        .Rows(I).Item("FinalApplChg") = FChGForInterBranchTrnChg
@@ -105,6 +107,7 @@ Partial Public Class bChargeCalcARS
        ''' </summary>
        Private Function FChGForMthsBelowMinBalForSingleVch(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False, Optional ByVal pPerMonthChgReq As Boolean = False) As Decimal
            Dim lChg As Decimal
+           Dim lFixedAdded As Decimal ' Fixed amounts included in the charge
            Try
                Dim lFromDt, lToDt As Date
                Dim lAmt As Decimal
@@ -183,6 +186,7 @@ Partial Public Class bChargeCalcARS
                                    lChg = lUnits * lRs.Item("Percentage") / 100
                                End If
                                lChg = lChg + lRs.Item("Fixed")
+                               lFixedAdded = lFixedAdded + lRs.Item("Fixed")
                                If lChg < lRs.Item("Minimum") Then
                                    If lRs.Item("Minimum") > 0 Then
                                        lChg = lRs.Item("Minimum")
@@ -225,7 +229,7 @@ Partial Public Class bChargeCalcARS
                        .Rows(I).Item("SlabTo") = lRs.Item("SlabTo")
                        .Rows(I).Item("FlatCharge") = lRs.Item("Flat")
                        .Rows(I).Item("Fixed") = lRs.Item("Fixed")
-                       .Rows(I).Item("CalculatedCharges") = FChGForMthsBelowMinBalForSingleVch - lRs.Item("Fixed")
+                       .Rows(I).Item("CalculatedCharges") = FChGForMthsBelowMinBalForSingleVch - lFixedAdded
                        .Rows(I).Item("MinCharges") = lRs.Item("Minimum")
                        .Rows(I).Item("MaxCharges") = lRs.Item("Maximum")
                        .Rows(I).Item("FinalApplChg") = FChGForMthsBelowMinBalForSingleVch
