@@ -87,6 +87,7 @@ Partial Public Class bChargeCalcARS
         Dim lOperationsInYear As Double = 0
         Dim i As Short
         Dim lChargeAmt As Decimal = 0
+        Dim lFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             lOperationsInYear = pSlabrange
             i = fFindSlabOnAmt(pSlabrange, pEndDt, pRsSlab, True)
@@ -122,6 +123,7 @@ Partial Public Class bChargeCalcARS
                         End If
                     End If
                     lChargeAmt = lChargeAmt + rsSlabRow.Item("Fixed")
+                    lFixedAdded = rsSlabRow.Item("Fixed")
                     If lChargeAmt < rsSlabRow.Item("Minimum") Then
                         If rsSlabRow.Item("Minimum") > 0 Then lChargeAmt = rsSlabRow.Item("Minimum")
                     ElseIf lChargeAmt > rsSlabRow.Item("Maximum") Then
@@ -147,9 +149,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1).Item("SlabTo") = rsSlabRow.Item("SlabTo")
                     .Rows(.Rows.Count - 1).Item("FlatCharge") = rsSlabRow.Item("Flat")
                     .Rows(.Rows.Count - 1).Item("Fixed") = rsSlabRow.Item("Fixed")
-                    ' Stored without Fixed but after Minimum and Maximum: a final charge of 60
-                    ' with Fixed 10 is recorded as 50.
-                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = lChargeAmt - rsSlabRow.Item("Fixed")
+                    ' Stored without any Fixed added but after Minimum and Maximum: a final
+                    ' charge of 60 with Fixed 10 added is recorded as 50.
+                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = lChargeAmt - lFixedAdded
                     .Rows(.Rows.Count - 1).Item("MinCharges") = rsSlabRow.Item("Minimum")
                     .Rows(.Rows.Count - 1).Item("MaxCharges") = rsSlabRow.Item("Maximum")
                     .Rows(.Rows.Count - 1).Item("FinalApplChg") = lChargeAmt
