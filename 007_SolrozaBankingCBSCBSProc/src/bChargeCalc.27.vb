@@ -31,7 +31,11 @@ Partial Public Class bChargeCalc
             Else
                 ' The quotient is rounded up before it is assigned to the Long, so a part block
                 ' counts as a whole block.
-                mNoOfBlocks = Ceil(mTotalAmount / rsSlab.Item("BlockNo"), 1)
+                If rsSlab.Item("BlockNo") > 0 Then
+                    mNoOfBlocks = Ceil(mTotalAmount / rsSlab.Item("BlockNo"), 1)
+                Else
+                    mNoOfBlocks = mTotalAmount
+                End If
                 ' Free blocks are deducted only when there is at least one block, so a zero count
                 ' is never made negative here.
                 If mNoOfBlocks > 0 Then
@@ -89,6 +93,7 @@ Partial Public Class bChargeCalc
         Dim mTotalAmount As Double = 0
         Dim mFinalAmount As Double
         Dim mTotalCharges As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             mTotalAmount = CDbl(pSlabrange)
             Dim RetVal As Short
@@ -114,7 +119,7 @@ Partial Public Class bChargeCalc
                     End If
                     ' With a block size, mTotalAmount is still the gross count here, so the
                     ' per-unit charge ignores Free.
-                    If rsSlab.Item("PerUnitCharge") > 0 Then
+                    If Not IsDBNull(rsSlab.Item("PerUnitCharge")) AndAlso rsSlab.Item("PerUnitCharge") > 0 Then
                         mTotalCharges = mTotalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
                     End If
                     ' When the unit count is positive and a Percentage or block rate is set, that
@@ -129,6 +134,7 @@ Partial Public Class bChargeCalc
                         End If
                     End If
                     mTotalCharges = mTotalCharges + rsSlab.Item("Fixed")
+                    mFixedAdded = rsSlab.Item("Fixed")
                     If mTotalCharges < rsSlab.Item("Minimum") Then
                         If rsSlab.Item("Minimum") > 0 Then
                             mTotalCharges = rsSlab.Item("Minimum")
@@ -152,9 +158,9 @@ Partial Public Class bChargeCalc
                     .Rows.Item(.Rows.Count - 1).Item("SlabTo") = rsSlab.Item("SlabTo")
                     .Rows.Item(.Rows.Count - 1).Item("FlatCharge") = rsSlab.Item("Flat")
                     .Rows.Item(.Rows.Count - 1).Item("Fixed") = rsSlab.Item("Fixed")
-                    ' CalculatedCharges is the final charge less Fixed, taken after Minimum or
-                    ' Maximum has been applied.
-                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - rsSlab.Item("Fixed"))
+                    ' CalculatedCharges is the final charge less any Fixed added, taken after
+                    ' Minimum or Maximum has been applied.
+                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - mFixedAdded)
                     .Rows.Item(.Rows.Count - 1).Item("MinCharges") = rsSlab.Item("Minimum")
                     .Rows.Item(.Rows.Count - 1).Item("MaxCharges") = rsSlab.Item("Maximum")
                     .Rows.Item(.Rows.Count - 1).Item("FinalApplChg") = mTotalCharges
@@ -175,6 +181,7 @@ Partial Public Class bChargeCalc
         Dim mTotalAmount As Double = 0
         Dim mFinalAmount As Double
         Dim mTotalCharges As Decimal
+        Dim mFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             Dim RetVal As Short
             RetVal = fFindSlabOnAmt(pInOpPrd, pEndDt, pRsSlab, True)
@@ -194,8 +201,7 @@ Partial Public Class bChargeCalc
                     If rsSlab.Item("PerUnitCharge") > 0 Then
                         ' The per-unit charge is taken on mTotalAmount, not on the count left
                         ' after Free.
-                        mFinalAmount = mTotalAmount
-                        mTotalCharges = mFinalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
+                        mTotalCharges = mTotalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
                     End If
                     ' As in the locker charge, a Percentage or block rate replaces the per-unit
                     ' charge when the count is positive.
@@ -209,6 +215,7 @@ Partial Public Class bChargeCalc
                         End If
                     End If
                     mTotalCharges = mTotalCharges + rsSlab.Item("Fixed")
+                    mFixedAdded = rsSlab.Item("Fixed")
                     If mTotalCharges < rsSlab.Item("Minimum") Then
                         If rsSlab.Item("Minimum") > 0 Then
                             mTotalCharges = rsSlab.Item("Minimum")
@@ -232,7 +239,7 @@ Partial Public Class bChargeCalc
                     .Rows.Item(.Rows.Count - 1).Item("SlabTo") = rsSlab.Item("SlabTo")
                     .Rows.Item(.Rows.Count - 1).Item("FlatCharge") = rsSlab.Item("Flat")
                     .Rows.Item(.Rows.Count - 1).Item("Fixed") = rsSlab.Item("Fixed")
-                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - rsSlab.Item("Fixed"))
+                    .Rows.Item(.Rows.Count - 1).Item("CalculatedCharges") = (mTotalCharges - mFixedAdded)
                     .Rows.Item(.Rows.Count - 1).Item("MinCharges") = rsSlab.Item("Minimum")
                     .Rows.Item(.Rows.Count - 1).Item("MaxCharges") = rsSlab.Item("Maximum")
                     .Rows.Item(.Rows.Count - 1).Item("FinalApplChg") = mTotalCharges

@@ -27,7 +27,11 @@ Partial Public Class bChargeCalcARS
                 ' The block count is rounded up before it is assigned to the Long, so a part block
                 ' counts as a whole one. Example: amount 10000, BlockNo 1000 and Free 2 give 10 - 2
                 ' = 8 units.
-                lNoOfUnits = Ceil(pAmount / rsSlabRow.Item("BlockNo"), 1)
+                If rsSlabRow.Item("BlockNo") > 0 Then
+                    lNoOfUnits = Ceil(pAmount / rsSlabRow.Item("BlockNo"), 1)
+                Else
+                    lNoOfUnits = pAmount
+                End If
                 If lNoOfUnits > 0 Then
                     lNoOfUnits = lNoOfUnits - IIf(IsDBNull(rsSlabRow.Item("Free")), 0, rsSlabRow.Item("Free"))
                 End If
@@ -83,6 +87,7 @@ Partial Public Class bChargeCalcARS
         Dim lOperationsInYear As Double = 0
         Dim i As Short
         Dim lChargeAmt As Decimal = 0
+        Dim lFixedAdded As Decimal ' Fixed amount included in the charge
         Try
             lOperationsInYear = pSlabrange
             i = fFindSlabOnAmt(pSlabrange, pEndDt, pRsSlab, True)
@@ -105,7 +110,7 @@ Partial Public Class bChargeCalcARS
                     End If
                     ' Example: 12 operations, no blocks, Free 2 and PerUnitCharge 15 give 10 * 15
                     ' = 150. A block or percentage charge computed below replaces this amount.
-                    If rsSlabRow.Item("PerUnitCharge") > 0 Then
+                    If Not IsDBNull(rsSlabRow.Item("PerUnitCharge")) AndAlso rsSlabRow.Item("PerUnitCharge") > 0 Then
                         lChargeAmt = lOperationsInYear * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
                     End If
                     If lNoOfUnits > 0 Then
@@ -118,6 +123,7 @@ Partial Public Class bChargeCalcARS
                         End If
                     End If
                     lChargeAmt = lChargeAmt + rsSlabRow.Item("Fixed")
+                    lFixedAdded = rsSlabRow.Item("Fixed")
                     If lChargeAmt < rsSlabRow.Item("Minimum") Then
                         If rsSlabRow.Item("Minimum") > 0 Then lChargeAmt = rsSlabRow.Item("Minimum")
                     ElseIf lChargeAmt > rsSlabRow.Item("Maximum") Then
@@ -143,9 +149,9 @@ Partial Public Class bChargeCalcARS
                     .Rows(.Rows.Count - 1).Item("SlabTo") = rsSlabRow.Item("SlabTo")
                     .Rows(.Rows.Count - 1).Item("FlatCharge") = rsSlabRow.Item("Flat")
                     .Rows(.Rows.Count - 1).Item("Fixed") = rsSlabRow.Item("Fixed")
-                    ' Stored without Fixed but after Minimum and Maximum: a final charge of 60
-                    ' with Fixed 10 is recorded as 50.
-                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = lChargeAmt - rsSlabRow.Item("Fixed")
+                    ' Stored without any Fixed added but after Minimum and Maximum: a final
+                    ' charge of 60 with Fixed 10 added is recorded as 50.
+                    .Rows(.Rows.Count - 1).Item("CalculatedCharges") = lChargeAmt - lFixedAdded
                     .Rows(.Rows.Count - 1).Item("MinCharges") = rsSlabRow.Item("Minimum")
                     .Rows(.Rows.Count - 1).Item("MaxCharges") = rsSlabRow.Item("Maximum")
                     .Rows(.Rows.Count - 1).Item("FinalApplChg") = lChargeAmt

@@ -340,8 +340,9 @@ Public Class bCommemoStockLost
     ''' Authorises a loss entry. The order is fixed: the operator check, then the stock reduction,
     ''' then the debit/credit voucher pair, then saving the record. pSpr is recorded as supervisor
     ''' and also as operator on both vouchers. The voucher amount is pAmt from the caller, not the
-    ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing,
-    ''' the supervisor equals the entry operator, or the save fails.
+    ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing or
+    ''' already authorised, the supervisor equals the entry operator, the code is not in the master,
+    ''' a branch other than 9999 has no currency record, or the save fails.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal, ByVal pBrCode As Integer) As Boolean
         Dim clsStockDt As New bCommemoStockDtl
@@ -355,6 +356,9 @@ Public Class bCommemoStockLost
                 If Me.SPR = Me.OPR Then
                     strError = "Entry Operator and Authoriser can not be same|"
                     Exit Function
+                ElseIf Me.Authorised = 1 Then
+                    strError = "Record Already Authorised|"
+                    Exit Function
                 Else
                     ' Pass and Reject both set Authorised to 1. Status tells them apart: 0 for
                     ' passed, 9 for rejected.
@@ -366,16 +370,22 @@ Public Class bCommemoStockLost
                     ' Ledger account numbers are carried as Double throughout this class.
                     Dim SbLgr As Double
                     Dim LostPlAcno As Double
-                    ' If the master lookup fails, pCurr stays Nothing and both account numbers
-                    ' stay 0. Those values then flow into the branch lookup and the vouchers.
+                    ' If the master lookup fails, nothing is changed or saved and no vouchers
+                    ' are posted.
                     If clsBookMst.GetRecordCode(CommemoCode.ToString.Trim, Nothing) = True Then
                         pCurr = clsBookMst.Currency.ToString.Trim
                         LostPlAcno = clsBookMst.LostPLAcno
                         SbLgr = clsBookMst.BalanceGlAcno
+                    Else
+                        strError = "Commemorative Code Not Found|"
+                        Exit Function
                     End If
                     Dim BrInvAcNo As Double
                     If clsBranchWise.GetRecord(BranchCode, pCurr) Then
                         BrInvAcNo = clsBranchWise.ReceivedGLACNO
+                    ElseIf BranchCode <> 9999 Then
+                        strError = "Branch Currency Record Not Found|"
+                        Exit Function
                     End If
                     ' NoOfUnits is passed as the stock quantity, so stock moves by units, not by
                     ' money.

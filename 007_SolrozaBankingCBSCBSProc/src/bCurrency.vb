@@ -49,8 +49,8 @@ Public Class bCurrency
     Public NostroGLAcName As String
     Private mvarGovtTrnGLAcno As Double 'local copy
     ''' <summary>
-    ''' Filled by GetRecord only when the income account is above 0. It is not written back by
-    ''' FillRs.
+    ''' Filled by GetRecord and GetRecordByNumCode when the income account is above 0, else
+    ''' cleared. It is not written back by FillRs.
     ''' </summary>
     Public IncomeGLAcName As String
     Private mvarIsLive As Integer 'local copy
@@ -164,10 +164,10 @@ Public Class bCurrency
                     End If
                 End If
             End If
-            ' This sits outside the success check, so the new-currency entry is added whenever the
-            ' mode is 1 and the save did not throw. It uses the same process ID 9999 as
+            ' The new-currency entry is added only when the mode is 1 and the save reported
+            ' success. It uses the same process ID 9999 as
             ' RecordChanges.
-            If UpdateMode = 1 Then
+            If UpdateMode = 1 AndAlso InsertUpdateRecord = True Then
                 Call ADDChangeHistory(9999, "Currency", "NumCode", NumCode, "New Currency " & NumCode & "-" & mvarCode, NumCode, 0, mvarOperator, mvarSupervisor, 1, CorrectedNode, NumCode, 0, Nothing, AuthoNode, 0)
             End If
         Catch ex As Exception
@@ -1247,7 +1247,7 @@ Public Class bCurrency
     ''' Loads one currency by Code into rsMain and copies it into the properties. Returns False when
     ''' no row is found, but rsMain is still replaced by the empty result. NostroGLAcName is looked
     ''' up even when the account is 0. IncomeGLAcName is looked up only when the account is above 0,
-    ''' so a name from an earlier load stays in place otherwise.
+    ''' and is cleared otherwise.
     ''' </summary>
     Public Function GetRecord(ByVal pCode As String) As Boolean
         Dim objCurrency As CBSData.dCurrency
@@ -1261,6 +1261,8 @@ Public Class bCurrency
 
                 If mvarIncomeGLAcno > 0 Then
                     IncomeGLAcName = gAccountName(mvarIncomeGLAcno)
+                Else
+                    IncomeGLAcName = ""
                 End If
                 GetRecord = True
             End If
@@ -1272,9 +1274,8 @@ Public Class bCurrency
     End Function
     ''' <summary>
     ''' Loads one currency by numeric code. Rows.Count is used as a Boolean, so any nonzero count
-    ''' counts as found. When nothing is found the function returns its default, False. Only
-    ''' NostroGLAcName is looked up, and only for an account above 0. IncomeGLAcName is not touched
-    ''' here.
+    ''' counts as found. When nothing is found the function returns its default, False.
+    ''' NostroGLAcName and IncomeGLAcName are looked up for an account above 0 and cleared otherwise.
     ''' </summary>
     Public Function GetRecordByNumCode(ByVal pCode As Integer) As Boolean
         Dim objCurrency As CBSData.dCurrency
@@ -1284,7 +1285,8 @@ Public Class bCurrency
             ' A count of 0 converts to False, any other count to True.
             If rsMain.Rows.Count Then
                 Call FillProperties()
-                If mvarNostroGLAcno > 0 Then NostroGLAcName = gAccountName(mvarNostroGLAcno)
+                If mvarNostroGLAcno > 0 Then NostroGLAcName = gAccountName(mvarNostroGLAcno) Else NostroGLAcName = ""
+                If mvarIncomeGLAcno > 0 Then IncomeGLAcName = gAccountName(mvarIncomeGLAcno) Else IncomeGLAcName = ""
                 GetRecordByNumCode = True
             End If
         Catch ex As Exception

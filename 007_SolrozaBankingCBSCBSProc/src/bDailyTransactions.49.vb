@@ -69,7 +69,7 @@ Partial Public Class bDailyTransactions
             Else
                 '---added 090103
                 If mvarCurrencyCode = "" Then
-                    gTerminalCurrency(mvarEntryNode)
+                    mvarCurrencyCode = gTerminalCurrency(mvarEntryNode)
                 End If
                 '---end 090103
                 Select Case mvarCurrencyCode
@@ -96,7 +96,7 @@ Partial Public Class bDailyTransactions
                 If cPCPSBills.GetRecord(CPCSTrn.CPCSAuto) Then
                     tmpAmt = cPCPSBills.PurchaseAmount
                 Else
-                    ErrorStr += " CPCS bills not found"
+                    ErrorStr += " CPCS bills not found|"
                     IsValidForBalanceShortCharges = False
                     Exit Function
                 End If
@@ -107,8 +107,7 @@ Partial Public Class bDailyTransactions
             ' Conversion to the account currency happens only for Normal and JournalForeign
             ' processing.
             If strCurrencyCode <> mvarCurrencyCode AndAlso (TrnProcessType = TransProcessEnum.Normal Or TrnProcessType = TransProcessEnum.JournalForeign) Then
-                tmpAmt = GetTransAmtConverToAcCurrency(mvarAmount, strBaseCurrencyCode, mvarCurrencyCode, strCurrencyCode, dEquivalentRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
-                WarningMessages += GetBusinessMessage(BusinessResource.TransResource, "Trn0066") & "|"
+                tmpAmt = GetTransAmtConverToAcCurrency(tmpAmt, strBaseCurrencyCode, mvarCurrencyCode, strCurrencyCode, dEquivalentRate, mvarCrDr, mvarCurrencyBuyingRate, mvarCurrencySellingRate)
                 WarningMessages += String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0066"), VB6.Format(tmpAmt, "0.00"), VB6.Format(mvarCurrencyBuyingRate, "0.00"), VB6.Format(mvarCurrencySellingRate, "0.0000")) & "|"
 
             End If
