@@ -152,13 +152,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         mSlabNo = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                     End If
                     ' A month with no matching slab adds nothing; the next month follows.
-                    If mSlabNo = -1 Then
-                        mLoopSDt = mLoopSDt.AddMonths(1)
-                        mLoopSDt = New Date(mLoopSDt.Year, mLoopSDt.Month, 1)
-                        mLoopEDt = New Date(mLoopSDt.Year, mLoopSDt.Month, Date.DaysInMonth(mLoopSDt.Year, mLoopSDt.Month))
-                        If mLoopEDt > CDate(pEndDt) Then mLoopEDt = pEndDt
-                        Continue Do
-                    End If
+                    If mSlabNo = -1 Then GoTo NextMonth
                     mTmpChg = 0
                     lSlabRow = pRsSlab.Rows(mSlabNo - 1)
                     If Not IsDBNull(lSlabRow.Item("Flat")) AndAlso lSlabRow.Item("Flat") > 0 Then
@@ -203,6 +197,7 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                     ' Only periods with a nonzero base type add to the running total.
                     mChg = mChg + mTmpChg
                 End If
+NextMonth:
                 mLoopSDt = mLoopSDt.AddMonths(1)
                 ' The start is reset to the 1st, so every period after the first covers a whole
                 ' month. For example, 31 Jan plus one month gives 29 Feb, which becomes 1 Feb.

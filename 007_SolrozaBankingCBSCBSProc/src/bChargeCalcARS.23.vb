@@ -147,13 +147,7 @@ Partial Public Class bChargeCalcARS
                        Else
                            lSlabFound = fFindSlabOnAmt(pAmt, pEndDt, pRsSlab, True)
                        End If
-                       If lSlabFound = -1 Then
-                           lFromDt = lFromDt.AddMonths(1)
-                           lFromDt = New DateTime(lFromDt.Year, lFromDt.Month, 1)
-                           lToDt = New DateTime(lFromDt.Year, lFromDt.Month, System.DateTime.DaysInMonth(lFromDt.Year, lFromDt.Month))
-                           If lToDt > pEndDt Then lToDt = pEndDt
-                           Continue Do
-                       End If
+                       If lSlabFound = -1 Then GoTo NextMonth
                        lChg = 0
                        lRs = pRsSlab.Rows(lSlabFound - 1)
                        If Not IsDBNull(lRs.Item("Flat")) AndAlso lRs.Item("Flat") > 0 Then
@@ -202,6 +196,7 @@ Partial Public Class bChargeCalcARS
                        FChGForMthsBelowMinBalForSingleVch = FChGForMthsBelowMinBalForSingleVch + lChg
                    End If
 
+NextMonth:
                    ' After the first window every month starts on the 1st, whatever day pStartDt
                    ' fell on.
                    lFromDt = lFromDt.AddMonths(1)
