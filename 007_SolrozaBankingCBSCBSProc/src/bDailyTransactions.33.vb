@@ -152,8 +152,7 @@ Partial Public Class bDailyTransactions
                 ' Only authorised, non-deleted entries of the batch are taken, so entries already
                 ' deleted are not marked a second time.
                 If rsDetTD.Rows.Count <> 0 Then
-                    Dim vWdl, vCAAuto
-                    vWdl = rsDetTD.Rows
+                    Dim vCAAuto
                     For FTDCtr = 0 To rsDetTD.Rows.Count - 1
                         vCAAuto = Split(rsDetTD.Rows(FTDCtr)("Auto").ToString, "^")
                         ' The entry the caller is deleting is skipped; only its batch partners get
