@@ -262,7 +262,6 @@ Partial Public Class bFDInteresEVBEFEN
     Public Function CalculateInt(Optional ByRef IsCalledFromDayBeging As Boolean = False) As Boolean
 
 
-        Dim lcurProvAmount As Decimal
 
         Dim dFlNo As Integer
         Dim rsCurrency As DataTable
@@ -310,7 +309,7 @@ Partial Public Class bFDInteresEVBEFEN
                     lintFrActype = lRowCurr.Item("code") ''Changed as per group
                     ' A null currency code is treated as an empty string in the lookups below.
                     lstrCurrency = IIf(IsDBNull(lRowCurr.Item("CurrencyCode")), "", lRowCurr.Item("CurrencyCode"))
-                    If objAcType.GetRecord(lintFrActype, lstrCurrency) AndAlso objAcType.BaseType = vcDeposit And objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote Then
+                    If objAcType.GetRecord(lintFrActype, lstrCurrency) AndAlso objAcType.BaseType = vcDeposit AndAlso (objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote) Then
                         ' The floating flag is read once per scheme and holds for every branch in
                         ' the loop below.
                         IsFloatingFD = objAcType.IsFloatingFD
@@ -426,7 +425,7 @@ Partial Public Class bFDInteresEVBEFEN
                                         'Here we are sending 0 for vCurOldBrSchProvAmount as we are going back date
                                         'As a result of reversal all provision account entries will be automatically deleted
 
-                                        PostAcForProv(lcurProvAmount, lintFrBranch, False, 0)
+                                        PostAcForProv(vCurBrProvision, lintFrBranch, False, 0)
                                     Else
                                         ' The previous provision for this branch and scheme goes
                                         ' with the new total so the posting can account for both.
@@ -479,6 +478,7 @@ Partial Public Class bFDInteresEVBEFEN
                     Return True
                 Else
                     RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
+                    Return True
                 End If
             End With
 
