@@ -217,7 +217,7 @@ Partial Public Class bFDInterest
             Dim lFDSch As Integer
             Dim ldecPmtInt As Decimal
             Dim ldecDepMonInst As Decimal
-            Dim ldecPreMatureInterestRate As Single
+            Dim ldecPreMatureInterestRate As Decimal
             Dim ldecMinBal As Decimal
             Dim lMinProductDay As Short
             Dim lintTotalmonth As Integer
@@ -256,7 +256,7 @@ Partial Public Class bFDInterest
                 ' first of the next month, and DateSerial rolls month 13 into January.
                 If objDeposit.DepositDate = pStDt Then
                     lintTotalmonth = DateDiff(DateInterval.Day, objDeposit.DepositDate, DateSerial(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month, DateTime.DaysInMonth(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month)), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
-                    ldecPmtInt = (objDeposit.InstallmentAmount * objDeposit.InterestRate * lintTotalmonth) / 36500
+                    ldecPmtInt = (objDeposit.InstallmentAmount * ldecPreMatureInterestRate * lintTotalmonth) / 36500
                     lStartDt = DateSerial(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month + 1, 1)
                     CalcRDDepInt = CalcRDDepInt + ldecPmtInt
                 End If
@@ -287,6 +287,7 @@ Partial Public Class bFDInterest
                         lFDSch = DateDiff(DateInterval.Month, objDeposit.DepositDate, lStartDt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
                         lFDSch = lFDSch / 2
                     ElseIf objDeposit.InstallmentFrequency = 3 Then
+                        lFDSch = DateDiff(DateInterval.Month, objDeposit.DepositDate, lStartDt, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
                         lFDSch = lFDSch / 3
                     End If
                     If objDeposit.InterestIndicator = 1 Then
@@ -317,7 +318,7 @@ Partial Public Class bFDInterest
                         End If
                     End If
 
-                    ldecPmtInt = ldecMinBal * objDeposit.InterestRate / 1200
+                    ldecPmtInt = ldecMinBal * ldecPreMatureInterestRate / 1200
                     CalcRDDepInt = CalcRDDepInt + ldecPmtInt
                     ' When InterestIndicator = 1, at months 3, 6, 9 and 12 the running total
                     ' becomes the amount added to later balances, so interest compounds quarterly.
@@ -355,7 +356,7 @@ Partial Public Class bFDInterest
                 ElseIf .InstallmentFrequency = 2 Then
                     lintInstallmentgap = 3
                 ElseIf .InstallmentFrequency = 3 Then
-                    lintInstallmentgap = 5
+                    lintInstallmentgap = 6
                 ElseIf .InstallmentFrequency = 4 Then
                     lintInstallmentgap = 12
                 End If
