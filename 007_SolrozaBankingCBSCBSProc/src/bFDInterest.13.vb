@@ -41,6 +41,7 @@ Partial Public Class bFDInterest
             ' Nothing is posted at all unless PartyEffect is set.
             If Not PartyEffect Then Exit Function
             vobjDailyTrans = New bDailyTransactions
+            vblnStatus = True
             vdouGLAAcNo = objAcType.TDSPayableGLAccount
             vdouIntPaidA = objAcType.InterestPaidAccount
             vdouIntPayA = objAcType.InterestPayableAccount
@@ -122,7 +123,7 @@ Partial Public Class bFDInterest
                         vblnStatus = False
                     End If
 
-                    If Not vblnStatus Then
+                    If vblnStatus Then
                         'To Post Tax Against Interest
                         If pIsTDSEntry = 1 Then
                             If vdouIntPayA <> vdouIntExpA Then
@@ -143,7 +144,7 @@ Partial Public Class bFDInterest
                     End If
 
                     ' Reversals stop here, so no distribution is made for a negative amount.
-                    If pCurAmt < 0 Then Exit Function
+                    If pCurAmt < 0 Then Return vblnStatus
                     If pIsTDSEntry = 0 Then
 
 
@@ -151,6 +152,7 @@ Partial Public Class bFDInterest
                             'Multi Int Apl Ac
                             If pCurTaxAmt <> 0 And pCurTaxAmt < pCurAmt Then pCurAmt = pCurAmt - pCurTaxAmt
                             strMultipleAccounts = fGetMultipleIntAplAc(pAcNo)
+                            vnTotDistAmt = 0
                             If strMultipleAccounts = "" Then GoTo ExitPostInt
 
                             vnTotDistAmt = pCurAmt
@@ -174,6 +176,7 @@ Partial Public Class bFDInterest
                             Next
                             'Insert Int Accounts 
                             vstrDistAccos = ""
+                            pCurAmt = pCurAmt + pCurAmtOverInt
                             For vlngMultiArr = 0 To UBound(varrAcs)
                                 ' Accounts that cannot be loaded, or whose status is 9, get no
                                 ' share. The debit below then covers less than the full amount.
@@ -184,10 +187,9 @@ Partial Public Class bFDInterest
                                         If varrAcs(vlngMultiArr) = objDeposit.Acno Then
                                             GoTo nextAcSeq
                                         End If
-                                        pCurAmt = pCurAmt + pCurAmtOverInt
                                         ' Each share is amount times percentage over 100, rounded
                                         ' to 2 places. For example, 1250.00 at 40 gives 500.00.
-                                        vcurIntAmount = CDec(Math.Round(((CType(pCurAmt, Single) * varrPCTs(vlngMultiArr)) / 100), 2))
+                                        vcurIntAmount = CDec(Math.Round(((pCurAmt * CDec(varrPCTs(vlngMultiArr))) / 100), 2))
                                         .CrDr = TransactionNatureEnum.Credit
                                         .AcNo = varrAcs(vlngMultiArr)
                                         .TrnType = 21
@@ -287,8 +289,9 @@ nextAcSeq:
                                 .TrnProcessType = TransProcessEnum.FDInterest
                                 .EntryNode = CType(mvarNodeid, Short)
                                 .AuthorisationNode = CType(mvarNodeid, Short)
-                                If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-
+                                If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                                    vnTotDistAmt = vTotDistAmt
+                                    Return False
                                 End If
                                 ' A second debit to the party account is made only when a non-zero
                                 ' payable account is set and it differs from the expense account.
@@ -328,7 +331,7 @@ ExitPostInt:
 
             End With
             vobjDailyTrans = Nothing
-            Exit Function
+            Return vblnStatus
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PostForCummPartyApplyForCloseAc", g_modName)
         End Try
