@@ -139,6 +139,7 @@ Partial Public Class bFDInterest
                 ' kept. Every later entry of this posting is then written to the same scroll, and
                 ' the shared entries to the same batch.
                 If mAcDailytrn.Proc_InsertTrans_SP(mTrn, 0, Nothing) = True Then
+                    PostForCummPartyApplyNew = True
                     vlngDailyScrollId = .dlyScrollID
                     vlngTDBatchNumber = .dlyTDBatchNo
                     If pIsTDSEntry <> 1 Then
@@ -170,7 +171,7 @@ Partial Public Class bFDInterest
                     PostForCummPartyApplyNew = False
                 End If
 
-                If PostForCummPartyApplyNew = True Then
+                If pIsTDSEntry <> 1 Then
                 ElseIf pIsTDSEntry = 1 Then
                     ' In a bank of nature 11, a tax entry on an account of a base type other than
                     ' 6 gets no counter-entry. Otherwise the tax is also posted on the interest GL
@@ -262,7 +263,7 @@ Partial Public Class bFDInterest
                                                     .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                                 End If
                                                 .RemitDetails.RemmiterName = mvarRemmiterName
-                                                If Trim(mPayFavouring(mLPCtr)) = "" Then
+                                                If mPayFavouring Is Nothing OrElse Trim(mPayFavouring(mLPCtr)) = "" Then
                                                     .RemitDetails.Favouring = mvarRemmiterName
                                                 Else
                                                     .RemitDetails.Favouring = Trim(mPayFavouring(mLPCtr))
@@ -313,8 +314,8 @@ Partial Public Class bFDInterest
 
                             Dim mCummPartyAcnos As String
                             ' The result is a "|"-separated list of records, each "^"-separated.
-                            ' Field 0 is the receiving account number, 1 the percentage, 5 a
-                            ' remitter name and 9 the favouring name. A record with fewer than 10
+                            ' Field 0 is the receiving account number, 1 the percentage, 5 the
+                            ' deposit number and 9 the favouring name. A record with fewer than 10
                             ' fields fails at index 9 and goes to the Catch.
                             mCummPartyAcnos = fGetMultipleIntAplAc(pAcNo)
 
@@ -371,6 +372,7 @@ Partial Public Class bFDInterest
                                             If mAcContraType = 6 AndAlso mAcContraSubType = 9 Then
                                             Else
                                                 pCurAmt = pCurAmt + pCurAmtOverInt
+                                                pCurAmtOverInt = 0
                                                 ' When nothing is left to share, the shortfall is
                                                 ' posted on side 6 to the charges receivable account
                                                 ' and returned through mRecoverableint. For example,
@@ -414,6 +416,7 @@ Partial Public Class bFDInterest
                                                     'Then issue the voucher
 
                                                     mInterest = Math.Round(pCurAmt * mIntPct(mLPCtr) / 100, 2)
+                                                    mRecoup = False
 
                                                     ' Contra type 1 with index 8 is paid by bankers
                                                     ' cheque "BC", and with index 5 by demand draft
@@ -434,6 +437,7 @@ Partial Public Class bFDInterest
                                                             .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                                         End If
 
+                                                        mvarRemmiterName = objDeposit.AcName
                                                         .RemitDetails.RemmiterName = mvarRemmiterName
                                                         If Trim(mPayFavouring(mLPCtr)) = "" Then
                                                             .RemitDetails.Favouring = mvarRemmiterName
@@ -650,6 +654,8 @@ Partial Public Class bFDInterest
                                 .dlyCurrencyRate = 1
                                 If mAcDailytrn.Proc_InsertTrans_SP(mTrn, 0, Nothing) = True Then
 
+                                Else
+                                    PostForCummPartyApplyNew = False
                                 End If
                                 ' With a separate interest GL, the deposit account also gets an
                                 ' entry of the same total on side 6 with type 26, and the deposit
