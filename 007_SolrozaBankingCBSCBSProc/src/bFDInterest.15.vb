@@ -19,7 +19,6 @@ Partial Public Class bFDInterest
         Dim lRsAccCode As DataTable = New DataTable
         Dim GCurrency As String = ""
         Dim vCurOldCummProvision As Decimal
-        Dim arrIBOACC As Decimal
         Dim row As DataRow = Nothing
 
         Try
@@ -104,7 +103,7 @@ Partial Public Class bFDInterest
                                     mvarBrSchemeTotal = vCurBrProvision
                                     RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0646"))
                                     If vblnIsCalledFromDayBegin Then  'reversal of provision will not happen since cumm will be rollovered
-                                        PostAcForProv(arrIBOACC, lBrCode, False, 0)
+                                        PostAcForProv(vCurBrProvision, lBrCode, False, 0)
                                     Else
                                         PostAcForProv(vCurBrProvision, lBrCode, True, vCurOldBrSchProvAmount)
                                     End If
@@ -135,6 +134,7 @@ Partial Public Class bFDInterest
 
             RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
 
+            CalculateIntFromCalculation = True
             Exit Function
 
         Catch ex As Exception
