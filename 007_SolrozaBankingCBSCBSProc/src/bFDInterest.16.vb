@@ -121,6 +121,7 @@ Partial Public Class bFDInterest
                 ' The scroll id and batch number are read back after the insert and kept, so every
                 ' later entry in this call is posted on the same scroll.
                 If mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing) Then
+                    PostForCummPartyApplyNewFORDrINTGB = True
                     vlngDailyScrollId = .dlyScrollID
                     vlngTDBatchNumber = .dlyTDBatchNo
                     If Not pIsTDSEntry = 1 Then
@@ -152,11 +153,12 @@ Partial Public Class bFDInterest
                     End If
                 Else
                     PostForCummPartyApplyNewFORDrINTGB = False
+                    Exit Function
                 End If
 
                 If pIsTDSEntry = 1 Then
                     ' The tax debit to the payable account is skipped when bank nature is 11 and
-                    ' the account is not a loan. The result of this insert is not checked.
+                    ' the account is not a loan. A failed insert makes the result False.
                     If Not (GetBankNature() = 11 And Not (gBaseType(pAcNo) = BaseTypeEnum.LoanAccounts)) Then
                         If Not IncomeAcNo = RecoverCustA Then
                             .dlyCrDr = TransactionNatureEnum.Debit
@@ -174,7 +176,9 @@ Partial Public Class bFDInterest
                             .CurrencyRate = 1
                             .dlyCurrencyAmt = .dlyTrnAmount
                             .dlyCurrencyRate = 1
-                            mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing)
+                            If Not mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing) Then
+                                PostForCummPartyApplyNewFORDrINTGB = False
+                            End If
                         End If
                     End If
                 End If
@@ -238,7 +242,7 @@ Partial Public Class bFDInterest
                                                 .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                             End If
                                             .RemitDetails.RemmiterName = mAcCombination
-                                            If Trim(mAcInfo(I)) = "" Then
+                                            If mAcInfo Is Nothing OrElse Trim(mAcInfo(I)) = "" Then
                                                 .RemitDetails.Favouring = mAcCombination
                                             Else
                                                 .RemitDetails.Favouring = Trim(mAcInfo(I))
@@ -272,6 +276,7 @@ Partial Public Class bFDInterest
                     Else
 
                         '*** if a/c is lienlabel a/c then do not calculate interest in npa exempted a/c
+                        vnTotDistAmt = 0
                         If mIsLienAc AndAlso (objAcType.IsNPAExempted = 1) Then GoTo HandleSkip
 
                         ' An empty result means there are no linked accounts, so nothing is
@@ -309,6 +314,8 @@ Partial Public Class bFDInterest
                         ' The variable now builds the "account=ratio / " list used in the final
                         ' narration.
                         mCustomerDetailsLUT = ""
+                        'Here Adding Interest Amount which will be deducted for next try on it...
+                        pCurAmt = pCurAmt + pCurAmtOverInt
                         For I = 0 To UBound(vACNos)
                             ' The deposit's own account is never credited a share.
                             If vACNos(I) = objDeposit.Acno Then
@@ -325,8 +332,6 @@ Partial Public Class bFDInterest
                             If CustA_Nature = BaseTypeEnum.LoanAccounts AndAlso vstrTranMode = 9 Then
                                 Continue For
                             End If
-                            'Here Adding Interest Amount which will be deducted for next try on it...
-                            pCurAmt = pCurAmt + pCurAmtOverInt
                             ' A non-positive amount means the tax exceeds the interest. The
                             ' shortfall is debited to the charges receivable account, reported
                             ' through mRecoverableint, and this account gets no credit.
@@ -366,11 +371,13 @@ Partial Public Class bFDInterest
                                 Continue For
                             End If
                             ' The share is the ratio percentage of the current amount, rounded to
-                            ' 2 decimals after conversion to Single, which keeps about 7
-                            ' significant digits. Example: 1000 at 33.33 gives 333.30. Rounded
+                            ' 2 decimals in Decimal arithmetic.
+                            ' Example: 1000 at 33.33 gives 333.30. Rounded
                             ' shares need not add up to the amount, so the combined debit uses the
                             ' summed shares.
-                            mDistAmt = Math.Round(CSng(pCurAmt) * vLienratios(I) / 100, 2)
+                            mDistAmt = Math.Round(pCurAmt * CDec(vLienratios(I)) / 100, 2)
+                            vIsRemitRtnNode = False
+                            .VoucherType = VoucherTypesEnum.Voucher
                             ' Savings or current accounts of deposit or inventory base type, pay
                             ' orders, and loans titled "R" are credited through bDailyTransactions
                             ' with remittance details. All other accounts get a direct ledger
@@ -384,7 +391,7 @@ Partial Public Class bFDInterest
                                 Else
                                     .VoucherType = VoucherTypesEnum.TransferVoucher
                                     .RemitDetails.SUBTRCODE = "DD"
-                                    .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
+                                    .RemitDetails.RemConstituentBankCode = GetConstBankCode(vACNos(I))
                                 End If
                                 .RemitDetails.RemmiterName = mAcCombination
                                 If Trim(mAcInfo(I)) = "" Then
@@ -409,15 +416,14 @@ Partial Public Class bFDInterest
                                 .VoucherType = VoucherTypesEnum.AnyReport
                                 .DepositNumber = 1
                             End If
-                            ' The flag is not cleared for each account, so after one account sets
-                            ' it, every later account in this loop goes through this path.
+                            ' The flag is cleared for each account above, so only an account that
+                            ' sets it goes through this path.
                             If vIsRemitRtnNode Then
                                 .CrDr = TransactionNatureEnum.Credit
                                 .AcNo = vACNos(I)
                                 .TrnType = DailyTrnTypeEnum.CreditWithInDebitAc
                                 .TrnDate = WorkingDate
                                 .Amount = mDistAmt
-                                .VoucherType = VoucherTypesEnum.Voucher
                                 .VoucherTakenFrom = ModuleTypesEnum.ModBegin
                                 .OperatorID = Operator_Renamed
                                 .Supervisor = Operator_Renamed
@@ -515,6 +521,8 @@ Partial Public Class bFDInterest
                             .dlyCurrencyAmt = .dlyTrnAmount
                             .dlyCurrencyRate = 1
                             If mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing) Then
+                            Else
+                                PostForCummPartyApplyNewFORDrINTGB = False
                             End If
 
                             ' When a separate, non-zero payable account exists, the deposit
@@ -537,7 +545,7 @@ Partial Public Class bFDInterest
                                 .Amount = mTotalCompoundAmt
                                 .dlyTrnAmount = mTotalCompoundAmt
                                 .dlyCrDr = TransactionNatureEnum.Debit
-                                .dlyParticulars = mCustomerDetailsLUT & "- Interest distributed into" & mCustomerDetailsLUT
+                                .dlyParticulars = objDeposit.Acno & "- Interest distributed into" & mCustomerDetailsLUT
                                 .dlyTrnType = DailyTrnTypeEnum.RefInterestPaid
                                 .dlyTrnProcessType = TransProcessEnum.OnlineProcess
                                 .dlyEntryNode = mvarNodeid
