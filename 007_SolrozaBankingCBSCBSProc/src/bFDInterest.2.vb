@@ -331,6 +331,7 @@ Partial Public Class bFDInterest
                                     mReqCummInt = Maturity(mDepositAmount, intprovmonths, provdays, IntLastProvDate, IntcalcReqDate, objDeposit.InterestRate, objDeposit.InterestIndicator, objDeposit.InterestFrequency, objDeposit.InterestReference, , ChkClosed)
                                 End If
 
+                                RSTDALLClosedAc = Nothing
                                 If dblTDSAmount > 0 Then
 
                                     'In case of joint/A/Bank/A/o accounts if TDS amount is recovered from other account
@@ -355,9 +356,9 @@ Partial Public Class bFDInterest
 
                                     ' The amount debited is the tax net of mvarLienCum as left
                                     ' by the earlier posting.
-                                    Call PostForCummPartyApplyNew(lngLienAcNo, dblTDSAmount - mvarLienCum, clsAccount.BranchCode, 1, False, False, Nothing, Nothing, False, , , False)
+                                    Call PostForCummPartyApplyNew(lngLienAcNo, dblTDSAmount - mvarLienCum, IIf(lngLienAcNo = objDeposit.Acno, objDeposit.BranchCode, clsAccount.BranchCode), 1, False, False, Nothing, Nothing, False, , , False)
 
-                                    Call PostForCummPaidApply(lngLienAcNo, dblTDSAmount, clsAccount.BranchCode, 3, 3, dblTDSRate)
+                                    Call PostForCummPaidApply(lngLienAcNo, dblTDSAmount, IIf(lngLienAcNo = objDeposit.Acno, objDeposit.BranchCode, clsAccount.BranchCode), 3, 3, dblTDSRate)
                                     If objDeposit.YearlyTax <> 0 Then
                                         ' The tax master records the same base the tax was
                                         ' worked on.
@@ -434,6 +435,7 @@ Partial Public Class bFDInterest
                             End If
 
                             If vCurIntProv <> 0 Then
+                                Call clsAccount.GetRecord(pAcNo)
                                 gAText = ""
                                 mvarRecordCntr = mvarRecordCntr + 1
                                 mvarRecordCntr = VB6.Format(mvarRecordCntr, "###")
