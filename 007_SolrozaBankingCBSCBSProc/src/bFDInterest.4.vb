@@ -115,6 +115,9 @@ Partial Public Class bFDInterest
                 ' already at maturity, 8 frequency not selected, 9 future deposit date, 11 date
                 ' check failed, and 1 or 2 for zero RD interest.
                 intNotApplyReason = 0
+                rDate_1 = Nothing
+                dDateQ = Nothing
+                decTotIntApp = 0
 
                 If objDeposit.GetRecordForIntCalc(pAcNo, intDepositNo) Then
 
@@ -451,14 +454,16 @@ ship_rdate:
                                         And objDeposit.EnticipatedInterest > 0 Then
                                             ' Anticipated interest already given is taken off this
                                             ' period's interest. If it is larger than the
-                                            ' interest, nothing is applied and EnticipatedInterest
-                                            ' stays as it is for a later period. For example, 500
-                                            ' less 200 gives 300 and clears it, while 150 against
-                                            ' 200 gives 0.
+                                            ' interest, nothing is applied and the interest is
+                                            ' taken off EnticipatedInterest, the rest staying for a
+                                            ' later period. For example, 500 less 200 gives 300
+                                            ' and clears it, while 150 against 200 gives 0 and
+                                            ' leaves 50.
                                             If decTotIntApp - objDeposit.EnticipatedInterest >= 0 Then
                                                 decTotIntApp = decTotIntApp - objDeposit.EnticipatedInterest
                                                 objDeposit.EnticipatedInterest = 0
                                             Else
+                                                objDeposit.EnticipatedInterest = objDeposit.EnticipatedInterest - decTotIntApp
                                                 decTotIntApp = 0
                                             End If
                                         End If
@@ -706,6 +711,7 @@ ship_rdate:
 
                                     lngSBAcNo = objDeposit.Acno
                                     decPayInt = 0
+                                    dtTransferTable = Nothing
                                     decChangedBrTaxPaid = 0
                                     decAddedTDS = 0
                                     decChangedBrTaxPaid = objDeposit.YearlyTax
@@ -803,6 +809,7 @@ ship_rdate:
                                         ' Tax is taken from TDSFromAcNo when it is set and valid.
                                         ' If GetRecord fails, lngSBAcNo stays at the deposit's own
                                         ' account from 582.
+                                        objAccounts = New bAccounts
                                         If Not IsDBNull(objDeposit.TDSFromAcNo) And objDeposit.TDSFromAcNo <> 0 Then
                                             If objAccounts.GetRecord(objDeposit.TDSFromAcNo) Then
                                                 If objAccounts.IsValidAccount() Then
