@@ -117,6 +117,7 @@ Partial Public Class bFDInterest
                 ' (branch, date, operator, voucher type, authorisation) carry over from the first
                 ' entry.
                 If objDailyTransDB.Proc_InsertTrans_SP(oTrans, 0, Nothing) Then
+                    PostForCummPaidApplyNew = True
                     If pIsFromApplyPrg = True Then
                         .dlyTrnType = Enums.EnumClass.ModuleTypesEnum.Advances
                         ' The aggregate entry goes to the tax account by default. For
@@ -152,7 +153,8 @@ Partial Public Class bFDInterest
                         .CurrencyRate = 1
                         .dlyCurrencyAmt = .dlyTrnAmount
                         .dlyCurrencyRate = 1
-                        If objDailyTransDB.Proc_InsertTrans_SP(oTrans, 0, Nothing) Then
+                        If Not objDailyTransDB.Proc_InsertTrans_SP(oTrans, 0, Nothing) Then
+                            PostForCummPaidApplyNew = False
                         End If
                     End If
                 End If
