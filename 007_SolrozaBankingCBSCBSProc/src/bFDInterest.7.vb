@@ -194,13 +194,14 @@ CreditParty:
 
                 If pIsForNonCum = True Then
                     '-- FOR NON-CUMMULATIVE
-                    If pCurTaxAmt <> 0 And pCurTaxAmt < pCurAmt Then
+                    If pCurTaxAmt <> 0 Then
                         pCurAmt = pCurAmt - pCurTaxAmt
                     End If
 
                     ' In the ECS case the whole net amount goes to the ECS deposit GL taken from
                     ' the INR currency record, and no split is made. Nothing is posted if that
-                    ' record or account cannot be read, or if the account is closed.
+                    ' record or account cannot be read, if the account is closed, or if the tax
+                    ' leaves no net amount.
                     If pIsPayThroughECS = True Then
                         Dim objCurrency As bCurrency
                         Dim dblECSDepoGLAc As Double
@@ -209,7 +210,7 @@ CreditParty:
                         If objCurrency.GetRecord("INR") = True Then
                             dblECSDepoGLAc = objCurrency.ECSDepositGLAc
                             If objDailyTrn.Accounts.GetRecord(dblECSDepoGLAc, RstBalance) = True Then
-                                If objDailyTrn.Accounts.Status <> AccountStatusEnum.AccountClosed Then
+                                If objDailyTrn.Accounts.Status <> AccountStatusEnum.AccountClosed AndAlso pCurAmt + pCurAmtOverInt > 0 Then
                                     pCurAmt = pCurAmt + pCurAmtOverInt
                                     pPostCurAmt = CDec(pCurAmt)
                                     With objDailyTrn
@@ -243,7 +244,7 @@ CreditParty:
                                                 .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                             End If
                                             .RemitDetails.RemmiterName = vsName
-                                            If Trim(arrFavouring(mCount)) = "" Then
+                                            If arrFavouring Is Nothing OrElse Trim(arrFavouring(mCount)) = "" Then
                                                 .RemitDetails.Favouring = vsName
                                             Else
                                                 .RemitDetails.Favouring = Trim(arrFavouring(mCount))
@@ -311,6 +312,9 @@ CreditParty:
                             arrRvdAC(mCount) = vsSplit(5)
                         Next
 
+                        ' The over-interest is added once, before any share is worked out.
+                        pCurAmt = pCurAmt + pCurAmtOverInt
+
                         vntRst = ""
                         For mCount = 0 To UBound(arrAcno)
                             ' The deposit's own account is skipped, so it never receives a share
@@ -330,11 +334,6 @@ CreditParty:
                                         GoTo NextItm
                                     End If
                                 End If
-
-                                ' This runs once for each beneficiary that passes the checks
-                                ' above, and it changes pCurAmt itself, so every later share is
-                                ' worked out from the raised figure.
-                                pCurAmt = pCurAmt + pCurAmtOverInt
 
                                 ' A zero or negative net amount means tax exceeds interest. The
                                 ' shortfall is debited to charges receivable instead, e.g. -200
@@ -366,13 +365,14 @@ CreditParty:
                                             '-- ERROR
                                         End If
                                     End With
+                                    Exit For
                                 Else
                                     ' Each share is rounded to 2 places on its own, e.g. 1234.56
                                     ' at 33.33 % gives 411.478 and posts 411.48. The shares can
                                     ' therefore add up to a few paise more or less than the
                                     ' amount. The debit leg below uses TotalAmount, the sum
                                     ' actually posted, so both sides still match.
-                                    pPostCurAmt = Math.Round(Convert.ToSingle(pCurAmt) * dblIntApplyPct(mCount) / 100, 2)
+                                    pPostCurAmt = Math.Round(pCurAmt * CDec(dblIntApplyPct(mCount)) / 100, 2)
 
                                     '-- pass credit
                                     With objDailyTrn
@@ -519,6 +519,8 @@ NextItm:
                         objDailyTrn.Amount = TotalAmount
                         objDailyTrn.CrDr = TransactionNatureEnum.Debit
                         objDailyTrn.TrnType = 21
+                        objDailyTrn.Authorised = 1
+                        objDailyTrn.RemitDetails = Nothing
                         objDailyTrn.Particulars = objDeposit.Acno & "- Interest distributed on " & objDeposit.DepositAmount & " from Int.Paid A/c " & lIntPaidAcNo
 
                         objDailyTrn.TrnProcessType = TransProcessEnum.WaitingForCashAuthorisation
@@ -553,7 +555,7 @@ NextItm:
                             objDailyTrn.ScrollID = vlngDailyScrollId
                             objDailyTrn.Amount = TotalAmount
                             objDailyTrn.CrDr = TransactionNatureEnum.Debit
-                            objDailyTrn.Particulars = vntRst & "- Interest distributed into" & vntRst
+                            objDailyTrn.Particulars = objDeposit.Acno & "- Interest distributed into" & vntRst
                             objDailyTrn.TrnType = 26
                             objDailyTrn.TrnProcessType = TransProcessEnum.WaitingForCashAuthorisation
                             objDailyTrn.EntryNode = mvarNodeid
