@@ -76,6 +76,7 @@ Partial Public Class bFDInterest
                 vnTotDistAmt = 0
                 vnTotIntAmt = 0
                 vnNetIntAmt = 0
+                ProvInt = 0
                 blnIsPreMaturity = False
 
                 ' When a deposit range is active, only deposit numbers from mvarFromDeposit to
@@ -92,7 +93,7 @@ Partial Public Class bFDInterest
 
                         ' Deposits with a forward cheque issued, with no deposit date, or dated
                         ' after IntDate get no provision.
-                        If Not IsDBNull(objDeposit.IsFwdChqIssued) And objDeposit.IsFwdChqIssued = 1 Then
+                        If Not IsDBNull(objDeposit.IsFwdChqIssued) AndAlso objDeposit.IsFwdChqIssued = 1 Then
                             Continue For
                         End If
 
@@ -175,7 +176,7 @@ Partial Public Class bFDInterest
 
                             ' If the deposit matured before IntDate, the period ends on the
                             ' maturity date instead.
-                            If IsDBNull(objDeposit.MaturityDate) = True Or CDate(objDeposit.MaturityDate) >= CDate(dtTillDate1) Then
+                            If IsDBNull(objDeposit.MaturityDate) = True OrElse CDate(objDeposit.MaturityDate) >= CDate(dtTillDate1) Then
                             Else
                                 dtTillDate1 = objDeposit.MaturityDate
                             End If
@@ -379,12 +380,12 @@ Partial Public Class bFDInterest
                                     ' Tax is taken from TDSFromAcNo when that is set and passes
                                     ' IsValidAccount. Otherwise it is taken from the deposit's own
                                     ' account.
-                                    If Not IsDBNull(objDeposit.TDSFromAcNo) And Not objDeposit.TDSFromAcNo = 0 Then
+                                    If Not IsDBNull(objDeposit.TDSFromAcNo) AndAlso Not objDeposit.TDSFromAcNo = 0 Then
 
-                                        ' From this call on, objAccount holds the TDS account's
-                                        ' record, so the branch code used below, the account name
-                                        ' printed in the report and the saved last-account number
-                                        ' all come from that account, not from pAcNo.
+                                        ' Until the tax is posted, objAccount holds the TDS
+                                        ' account's record, so the branch code used for the tax
+                                        ' postings comes from that account. The record of pAcNo
+                                        ' is loaded again afterwards.
                                         If objAccount.GetRecord(objDeposit.TDSFromAcNo, Nothing, 0, 0, True, True) = True Then
 
                                             If objAccount.IsValidAccount() = True Then
@@ -404,6 +405,8 @@ Partial Public Class bFDInterest
                                         PostForCummPaidApply(acno, ProvInt, IIf(objAccount.BranchCode = 0, objDeposit.BranchCode, objAccount.BranchCode), 3, 3, dblTaxRate, False, "")
                                         AddRecToTDSMaster(ProvInt, ProvInt, dblTaxRate)
                                     End If
+
+                                    objAccount.GetRecord(pAcNo, Nothing, 0, 0, True, True)
                                 End If
 
                             End If
