@@ -123,7 +123,7 @@ Partial Public Class bFDInterest_Old
                         If vblnIsCalledFromDayBegin = True Then
                             .Particulars = " Interest Paid for AcNo :" & mvarFromAc & "/" & mvarFromDeposit & " Day-Begin"
                         Else
-                            .Particulars = " Interest Paid from AcNo :" & mvarFromAc & "/" & mvarFromDeposit & mvarToAc & "/" & mvarToDeposit
+                            .Particulars = " Interest Paid from AcNo :" & mvarFromAc & "/" & mvarFromDeposit & " to " & mvarToAc & "/" & mvarToDeposit
                         End If
                     ElseIf pGLPLAcNoFor = 2 Then
                         .AcNo = mPayableAcNo
@@ -169,15 +169,14 @@ Partial Public Class bFDInterest_Old
                     ' A zero scroll id is treated as not set and is not passed to the record.
                     If vlngDailyScrollId <> 0 Then .ScrollID = vlngDailyScrollId
 
-                    ' The batch number is taken only while the field is still zero. After the
-                    ' first posting, this object reuses that batch for every later posting.
-                    If vlngTDBatchNumber = Nothing Then
-                        vlngTDBatchNumber = .TDBatchNumber
-                    End If
+                    ' The batch number is taken from the first posting, once its insert has
+                    ' given it one. Every later posting of this instance reuses that batch.
+                    If vlngTDBatchNumber <> Nothing Then .TDBatchNumber = vlngTDBatchNumber
 
 
                     If .InsertUpdateRecord(DataUpdateEnum.INSERT) Then
-
+                        PostForCummPaidApplyForTDSCloseAc = True
+                        If vlngTDBatchNumber = Nothing Then vlngTDBatchNumber = .TDBatchNumber
                     End If
 
                 End With
