@@ -382,6 +382,7 @@ Partial Public Class bFDInterest_Old
                                     If (PartyEffect) Then
                                         lngCustAcNo = objDeposit.Acno()
                                         dblLastProvAmt = 0
+                                        dbrDeposits = Nothing
                                         If dblTDSAmt > 0 Then
                                             datIntStartDate = WorkingDate
                                             ' The days from WorkingDate to maturity are split
@@ -418,6 +419,7 @@ Partial Public Class bFDInterest_Old
                                             dblMatAmt = Maturity(dblPaidAmount, intCalcMnths, intLastCalcDays, datFDIntAppDate, datIntEndDate, objDeposit.InterestRate, objDeposit.InterestIndicator, objDeposit.InterestFrequency, objDeposit.InterestReference, 0, blnUpdateLastProvDate, False)
                                         End If
                                         If dblTDSAmt > 0 Then
+                                            objAccounts = New bAccounts
                                             If Not (IsDBNull(objDeposit.TDSFromAcNo)) And (objDeposit.TDSFromAcNo <> 0) Then
                                                 ' If GetRecord fails, lngCustAcNo keeps the
                                                 ' deposit's own account number set above.
