@@ -233,7 +233,7 @@ Partial Public Class bFDInterest_Old
                         If vblnPostSuccess Then
                             With objDailyTrn
                                 If llngCount = 1 Then
-                                    .CrDr = TransactionNatureEnum.Debit
+                                    .CrDr = If(IsReversed, TransactionNatureEnum.Credit, TransactionNatureEnum.Debit)
                                     .Particulars = " Paid A/c - Agg. Interest Provision for Branch " & pBrCode & " Scheme : " & CStr(objDeposit.Scheme)
                                 Else
                                     .CrDr = TransactionNatureEnum.Credit
@@ -244,7 +244,7 @@ Partial Public Class bFDInterest_Old
                                 .AcNo = mInterestPaidAcNo
                                 .DepositNumber = 0
                                 .TrnDate = WorkingDate
-                                .Amount = pCurAmt
+                                .Amount = If(llngCount = 1, pCurAmt, vCurVal)
                                 .VoucherType = VoucherTypesEnum.JournalVoucher
                                 .VoucherTakenFrom = ModuleTypesEnum.DayEndProcess
                                 .OperatorID = Operator_Renamed
