@@ -120,6 +120,7 @@ Partial Public Class bFDInterest_Old
                 .ScrollID = vlngDailyScrollId
                 If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                     mPartyName = .Accounts.Name
+                    mOK = True
                     ' The first successful insert supplies the scroll and batch numbers. They are
                     ' stored on the instance and reused by every later posting in this call and in
                     ' later calls, so all entries share one scroll.
@@ -152,8 +153,9 @@ Partial Public Class bFDInterest_Old
                 Else
                     mOK = False
                 End If
-                ' Reaching the tax section depends on mOK staying False.
-                If mOK Then Exit Function
+                ' Reaching the tax section depends on mOK being True.
+                If Not mOK Then Exit Function
+                PostForCummPartyApply = True
                 '--------- TDS Section - Reverse Transaction - Separate Entry  -------------------
                 If pIsTDSEntry = 1 Then
                     ' For a tax entry, a CBS bank with a non-deposit account gets no payable-side
@@ -229,7 +231,7 @@ Partial Public Class bFDInterest_Old
                                         .RemitDetails.RemConstituentBankCode = GetConstBankCode(.AcNo)
                                     End If
                                     .RemitDetails.RemmiterName = mPartyName 'RemmiterName
-                                    If Trim(eSplitItem(eArrLoop)) = "" Then                              'Favouring Name
+                                    If eSplitItem Is Nothing OrElse Trim(eSplitItem(eArrLoop)) = "" Then                              'Favouring Name
                                         .RemitDetails.Favouring = mPartyName  'RemmiterName
                                     Else
                                         .RemitDetails.Favouring = Trim(eSplitItem(eArrLoop))
@@ -293,6 +295,9 @@ Partial Public Class bFDInterest_Old
                         eCustNo(eArrLoop) = vntSplitItem(5)
                     Next
                     vntArrlineItem = ""
+                    ' The over-interest amount is added once, so every target's share is taken
+                    ' from the same total. With 900 and 50, each target splits 950.
+                    pCurAmt = pCurAmt + pCurAmtOverInt
                     For eArrLoop = 0 To UBound(eInterestRate)
                         ' Targets that are missing or closed are skipped. Deposit targets are
                         ' looked up with the deposit flag set.
@@ -306,10 +311,6 @@ Partial Public Class bFDInterest_Old
                                 If eInterestRate(eArrLoop) = Me.objDeposit.Acno Then
                                     '-----7.4.2024, Dont apply Interest again for delay days followed by bValidate---
                                 Else
-                                    ' This runs once for each eligible target, so pCurAmtOverInt
-                                    ' is added again on every pass. With 900 and 50, the first
-                                    ' target splits 950 and the second splits 1000.
-                                    pCurAmt = pCurAmt + pCurAmtOverInt
                                     ' When the net amount is zero or negative, nothing is credited
                                     ' to targets. The absolute value is debited to the charges
                                     ' receivable account and returned through mRecoverableint. For
@@ -340,11 +341,11 @@ Partial Public Class bFDInterest_Old
                                         End With
                                     Else
                                         ' Each share is the current amount times the percentage
-                                        ' over 100, computed through Single. For example, 950 at
+                                        ' over 100, computed in Decimal. For example, 950 at
                                         ' 40 gives 380. Shares are not rounded or balanced to the
                                         ' total; eTotalTransAmount sums only the shares actually
                                         ' inserted.
-                                        eCurAmount = CSng(pCurAmt) * ePercentage(eArrLoop) / 100
+                                        eCurAmount = pCurAmt * CDec(ePercentage(eArrLoop)) / 100
                                         With objDailyTran
                                             .CrDr = TransactionNatureEnum.Credit
                                             .AcNo = eInterestRate(eArrLoop)
@@ -429,12 +430,15 @@ Partial Public Class bFDInterest_Old
                         objDailyTran.AcNo = mIntPayableAc
                     Else
                         objDailyTran.AcNo = pAcNo
+                        objDailyTran.DepositNumber = Me.objDeposit.DepositNumber
                     End If
                     objDailyTran.Amount = eTotalTransAmount
                     objDailyTran.CrDr = TransactionNatureEnum.Debit
                     objDailyTran.Particulars = Me.objDeposit.Acno & "- Interest distributed on " & Me.objDeposit.DepositAmount & " from Int.Paid A/c " & mInterestAc
                     objDailyTran.TrnProcessType = TransProcessEnum.Posting
                     If objDailyTran.InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                    Else
+                        PostForCummPartyApply = False
                     End If
                     ' When the payable account is separate and non-zero, the deposit account is
                     ' also debited. Its fields are reset first because the last credit may have
@@ -456,7 +460,7 @@ Partial Public Class bFDInterest_Old
                         objDailyTran.CrDr = TransactionNatureEnum.Debit
                         ' vntArrlineItem holds the "account=percent / " list built as each credit
                         ' succeeds.
-                        objDailyTran.Particulars = vntArrlineItem & "- Interest distributed into" & vntArrlineItem
+                        objDailyTran.Particulars = Me.objDeposit.Acno & "- Interest distributed into" & vntArrlineItem
                         objDailyTran.TrnType = TransactionTypeEnum.OtherRecovery
                         objDailyTran.TrnProcessType = TransProcessEnum.Posting
                         If objDailyTran.InsertUpdateRecord(DataUpdateEnum.Insert) Then
