@@ -68,6 +68,7 @@ Partial Public Class bFDInterest_Old
                 ' vnTotDistAmt is reset for each deposit because UpdateDepositMst receives it at
                 ' the end of the same pass.
                 vnTotDistAmt = 0
+                vnCalcTDS = 0
                 ProvAmount = 0
                 vnInterestProvision = 0
                 vblnProvDone = False
@@ -176,9 +177,9 @@ Partial Public Class bFDInterest_Old
                                 DayDiff = 0
                             Else
                                 DayDiff = DateDiff(DateInterval.Day, CDate(pdtmMatDate), CDate(tdate)) + 1
-                                If (DayDiff Mod vnLDay) = 0 Then
-                                    MonthDiff = MonthDiff + 1
-                                    DayDiff = DayDiff - vnLDay
+                                If DayDiff > 0 AndAlso (DayDiff Mod vnLDay) = 0 Then
+                                    MonthDiff = MonthDiff + DayDiff \ vnLDay
+                                    DayDiff = 0
                                 End If
                             End If
 
@@ -197,9 +198,9 @@ Partial Public Class bFDInterest_Old
                             End If
 
                             ' The daily-product scheme is taken from the account (mo), not from
-                            ' the account type. Each day from the start date to tdate adds the
+                            ' the account type. Each month from the start date to tdate adds the
                             ' minimum balance times rate/1200. For example, 10000 at 6% adds 50
-                            ' for each day.
+                            ' for each month.
                             If mo.SchemeNature = "D" Then
                                 Dim dtmDepStartDate As Date
 
@@ -211,7 +212,7 @@ Partial Public Class bFDInterest_Old
                                     pdblAmount = ChkDailyProdWithCtrl(pdblAmount)
 
                                     ProvAmount = ProvAmount + (pdblAmount * objDeposit.InterestRate / CDec(1200))
-                                    DepStartDate = DepStartDate.AddDays(1)
+                                    DepStartDate = dtmDepStartDate
                                 Loop
                             Else
                                 ' When the due date has passed, the first Maturity call gives the
@@ -336,8 +337,8 @@ Partial Public Class bFDInterest_Old
                                 If vnCalcTDS > 0 Then
                                     ' Tax is taken from TDSFromAcNo only when that account loads
                                     ' and is valid; otherwise it stays on the deposit account.
-                                    ' Loading it replaces mo, and later uses of mo in this pass
-                                    ' see that account.
+                                    ' Loading it replaces mo for the tax posting, after which mo
+                                    ' is reloaded for this account.
                                     If Not IsDBNull(objDeposit.TDSFromAcNo) And objDeposit.TDSFromAcNo <> 0 Then
 
                                         If mo.GetRecord(objDeposit.TDSFromAcNo) Then
@@ -360,6 +361,9 @@ Partial Public Class bFDInterest_Old
                                         PostForCummPaidApply(AcNo, vnCalcTDS, IIf(mo.BranchCode = Nothing, objDeposit.BranchCode, mo.BranchCode), 3, 3, pdblflaterate, False)
 
                                         AddRecToTDSMaster(vnCalcTDS, vnCalcTDS, pdblflaterate)
+                                    End If
+                                    If Not IsDBNull(objDeposit.TDSFromAcNo) AndAlso objDeposit.TDSFromAcNo <> 0 Then
+                                        mo.GetRecord(pAcNo)
                                     End If
                                 End If
                             End If
