@@ -168,10 +168,10 @@ Partial Public Class bFDInterest_Old
 
             stdt = pStDt
             If nMinDaysToAllowInterest > 0 Then
-                ' MinimumProductDay becomes the start day of the monthly periods. The Date
-                ' constructor throws if that day does not exist in the month of pStDt, for example
-                ' 31 in April.
-                stdt = New Date(stdt.Year, stdt.Month, nMinDaysToAllowInterest)
+                ' MinimumProductDay becomes the start day of the monthly periods. If that day does
+                ' not exist in the month of pStDt, the last day of that month is used, for example
+                ' 30 for 31 in April.
+                stdt = New Date(stdt.Year, stdt.Month, Math.Min(CInt(nMinDaysToAllowInterest), Date.DaysInMonth(stdt.Year, stdt.Month)))
             End If
             ' Only co-operative banks cap the monthly balance at the installment dues.
             If GetBankNature() = BankNatureEnum.CoOperativeBank Then
@@ -212,9 +212,9 @@ Partial Public Class bFDInterest_Old
                 varStartDate = stdt
                 varDueDate = New Date(stdt.Year, stdt.Month, LDay(stdt.Month))
 
-                ' Uses >=, so a month ending exactly on pEndDt counts as partial. Without
-                ' AllowIntOnPartMth that month earns nothing and the loop ends.
-                If varDueDate >= pEndDt Then
+                ' Uses >, so a month ending exactly on pEndDt earns in full. Without
+                ' AllowIntOnPartMth a partial last month earns nothing and the loop ends.
+                If varDueDate > pEndDt Then
                     If Not varBlnIsMinAmount Then
                         Exit Do
                     End If
@@ -338,7 +338,7 @@ Partial Public Class bFDInterest_Old
                     ' deposit on the 20th of a 31-day month gives 12 days, so 1,000 × 9 × 12 /
                     ' 36500 = 2.96.
                     vdays = DateDiff(DateInterval.Day, objDeposit.DepositDate, DateSerial(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month, Date.DaysInMonth(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month))) + 1
-                    vdayintrst = ((objDeposit.InstallmentAmount * objDeposit.InterestRate * vdays) / 36500)
+                    vdayintrst = ((objDeposit.InstallmentAmount * varInterestRate * vdays) / 36500)
                     ' Monthly periods then start on the 1st of the next month; DateSerial rolls
                     ' month 13 over into January of the next year.
                     stdt = DateSerial(CDate(objDeposit.DepositDate).Year, CDate(objDeposit.DepositDate).Month + 1, 1)
@@ -350,7 +350,7 @@ Partial Public Class bFDInterest_Old
                 End If
 
                 If nMinDaysToAllowInterest > 0 Then
-                    stdt = New Date(stdt.Year, stdt.Month, nMinDaysToAllowInterest)
+                    stdt = New Date(stdt.Year, stdt.Month, Math.Min(CInt(nMinDaysToAllowInterest), Date.DaysInMonth(stdt.Year, stdt.Month)))
                 End If
                 varIntOSAmount = 0.0#
                 Do While stdt <= pEndDt
@@ -380,7 +380,7 @@ Partial Public Class bFDInterest_Old
                         vmonths = DateDiff(DateInterval.Month, objDeposit.DepositDate, stdt) + 1
                         vmonths = vmonths / 2
                     ElseIf objDeposit.InstallmentFrequency = EnumInterestFreq.Quarterly Then
-                        vmonths = (vmonths / 3)
+                        vmonths = (DateDiff(DateInterval.Month, objDeposit.DepositDate, stdt) \ 3) + 1
                     End If
                     '----------------------------------------------------------
                     'Fixed for Interest calculation for RD account on 06-Jun-2003 
@@ -415,7 +415,7 @@ Partial Public Class bFDInterest_Old
                         End If
                     End If
                     '-----------------------------------------------------------
-                    vdayintrst = (varOSAmount * (objDeposit.InterestRate)) / 1200            'Per Month of the Oustanding
+                    vdayintrst = (varOSAmount * (varInterestRate)) / 1200            'Per Month of the Oustanding
                     varRetValue = varRetValue + vdayintrst
 
     LoopWith:
@@ -456,6 +456,7 @@ Partial Public Class bFDInterest_Old
         Dim nNoOfDuesTillDate As Short
         Dim i As Short
         Dim nMonths As Short
+        Dim nDays As Short
 
         Try
             With objDeposit
@@ -468,11 +469,18 @@ Partial Public Class bFDInterest_Old
                         nMonths = 6
                     Case EnumInterestFreq.Yearly
                         nMonths = 12
+                    Case EnumInterestFreq.Daily
+                        nDays = 1
+                    Case EnumInterestFreq.Weekly
+                        nDays = 7
+                    Case EnumInterestFreq.Fortnightly
+                        nDays = 15
                 End Select
                 dtInstDueDate = objDeposit.DepositDate
                 Do While CDate(dtInstDueDate) < CDate(pAsOnDt)
                     nNoOfDuesTillDate = nNoOfDuesTillDate + 1
                     dtInstDueDate = DateAdd(DateInterval.Month, nMonths, dtInstDueDate)
+                    dtInstDueDate = DateAdd(DateInterval.Day, nDays, dtInstDueDate)
 
                 Loop
 
