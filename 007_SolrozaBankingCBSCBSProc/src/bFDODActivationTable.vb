@@ -325,6 +325,7 @@ Partial Public Class bFDODActivationTable
             With rsMain
 
                 .Rows(0).Item("BatchId") = IIf(BatchID = 0, DBNull.Value, BatchID)
+                .Rows(0).Item("SerialNo") = SerialNo
                 .Rows(0).Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
                 .Rows(0).Item("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
                 .Rows(0).Item("CustNo") = IIf(CustNo = 0, DBNull.Value, CustNo)
