@@ -292,7 +292,7 @@ Public Class bFDPnlIntWaive
 
             Else
                 '--For UPDATE Operation
-                GetRecord(Acno, DepositNo)
+                rsMain = rsCommon.GetRecord(Acno, DepositNo, "", Nothing)
 
 
             End If
