@@ -286,6 +286,7 @@ Public Class bFDStock
         Dim blnFDStockInventoryInd As Short
         Try
             IsValid = True
+            ErrorStr = ""
             MyBankPara = New bBankParameters
             ldata = New dFDStock
 
