@@ -234,7 +234,7 @@ Public Class bFPData
             mvarAuthorised = IIf(IsDBNull(rsTemp("Authorised")), 0, rsTemp("Authorised"))
             mvarSupervisor = IIf(IsDBNull(rsTemp("Supervisor")), 0, rsTemp("Supervisor"))
             mvarAuthoNode = IIf(IsDBNull(rsTemp("AuthoNode")), 0, rsTemp("AuthoNode"))
-            mvarAuthorisedDateTime = GetDateForDB(rsTemp("AuthorisedDateTime"))
+            mvarAuthorisedDateTime = GetDateFromDB(rsTemp("AuthorisedDateTime"))
             mvarStatus = IIf(IsDBNull(rsTemp("Status")), 0, rsTemp("Status"))
             mvarDeviceType = IIf(IsDBNull(rsTemp("DeviceType")), 0, rsTemp("DeviceType"))
         Catch ex As Exception
