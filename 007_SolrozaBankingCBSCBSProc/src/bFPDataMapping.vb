@@ -107,7 +107,7 @@ Public Class bFPDataMapping
     Private rsMain As DataTable
 
     ''' <summary>
-    ''' EntryTime is not read here, so after GetRecord it keeps whatever value it held before.
+    ''' EntryTime is read here as well, so after GetRecord it holds the stored entry time.
     ''' </summary>
     Private Sub FillProperties()
 
@@ -120,6 +120,7 @@ Public Class bFPDataMapping
                 mvarAcno = IIf(IsDBNull(.Item("Acno")), 0, .Item("Acno"))
                 mvarSignatoriesNo = IIf(IsDBNull(.Item("SignatoriesNo")), 0, .Item("SignatoriesNo"))
                 mvarStatus = IIf(IsDBNull(.Item("Status")), 0, .Item("Status"))
+                mvarEntryTime = IIf(IsDBNull(.Item("EntryTime")), Nothing, .Item("EntryTime"))
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillProperties", gModuleName)
@@ -204,7 +205,7 @@ Public Class bFPDataMapping
 
             ' With no record loaded, any mode adds a new blank row. Otherwise row 0 of the loaded
             ' table is overwritten in place by FillRs.
-            If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
+            If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 OrElse UpdateMode = DataUpdateEnum.Insert Then
 
                 ' Both keys are passed as -1 to fetch the table shape, and the new row is then
                 ' filled by FillRs.
