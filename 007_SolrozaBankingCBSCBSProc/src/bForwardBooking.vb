@@ -827,6 +827,7 @@ Public Class bForwardBooking
                 mvarVoucherTakenFrom = IIf(IsDBNull(.Rows(0).Item("VoucherTakenFrom")), 0, (.Rows(0).Item("VoucherTakenFrom")))
                 mvarVoucherType = IIf(IsDBNull(.Rows(0).Item("VoucherType")), 0, (.Rows(0).Item("VoucherType")))
                 mvarScrollID = IIf(IsDBNull(.Rows(0).Item("ScrollID")), 0, (.Rows(0).Item("ScrollID")))
+                mvarTDBatchNumber = IIf(IsDBNull(.Rows(0).Item("TDBatchNumber")), 0, (.Rows(0).Item("TDBatchNumber")))
                 mvarAdviceFlag = IIf(IsDBNull(.Rows(0).Item("AdviceFlag")), 0, (.Rows(0).Item("AdviceFlag")))
                 mvarSystemGenerated = IIf(IsDBNull(.Rows(0).Item("SystemGenerated")), 0, (.Rows(0).Item("SystemGenerated")))
                 mvarCorrectionInd = IIf(IsDBNull(.Rows(0).Item("CorrectionInd")), 0, (.Rows(0).Item("CorrectionInd")))
