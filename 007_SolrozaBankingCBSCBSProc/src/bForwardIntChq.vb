@@ -279,6 +279,8 @@ Public Class bForwardIntChq
                 .Rows(0)("PaidOperator") = IIf(PaidOperator = 0, System.DBNull.Value, PaidOperator)
                 .Rows(0)("PaidSupervisor") = IIf(PaidSupervisor = 0, System.DBNull.Value, PaidSupervisor)
                 .Rows(0)("Status") = IIf(Status = 0, System.DBNull.Value, Status)
+                .Rows(0)("PrintOperator") = IIf(PrintOperator = 0, System.DBNull.Value, PrintOperator)
+                .Rows(0)("PrintSupervisor") = IIf(PrintSupervisor = 0, System.DBNull.Value, PrintSupervisor)
             End With
         Catch excp As Exception
             Throw LANVOVEXError(excp, "FillRs", g_modName)
@@ -327,7 +329,7 @@ Public Class bForwardIntChq
             End If
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
-                rsMain.Rows.Add(rsMain)
+                rsMain.Rows.Add(rsMain.NewRow())
             End If
 
             Call FillRs()
@@ -446,7 +448,7 @@ Public Class bForwardIntChq
             ' below and must be restored for the next deposit.
             pWorkDate = pEndDate
             For Each dRow As DataRow In lDt.Rows
-                If IsDBNull(dRow("IsFwdChqIssued")) Then
+                If IsDBNull(dRow("IsFwdChqIssued")) Or IsDBNull(dRow("InterestFrequency")) Then
                     Continue For
                 End If
 
@@ -493,6 +495,8 @@ Public Class bForwardIntChq
                 Select Case dRow("InterestFrequency")
                     Case vcMonthly
                         lMaturityDate = DateAdd(DateInterval.Month, 1, lInterestPaidDate)
+                        lIntFrequency = 1
+                        lIntRefNo = 0
                     Case vcQuaterly
                         lMaturityDate = DateAdd(DateInterval.Month, 3, lInterestPaidDate)
                         lIntFrequency = 3
