@@ -83,9 +83,9 @@ Partial Public Class bFriTrans
                     Me.Acno = r("Acno")
                     Me.Amount = Math.Abs(r("totalAmt"))
 
-                    ' A row whose branch account is not found is skipped entirely, with no posting
-                    ' on either side.
-                    If objDaily.Accounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
+                    ' A row whose branch account or head office account is not found is skipped
+                    ' entirely, with no posting on either side.
+                    If objDaily.Accounts.GetRecord(CodeHO, Nothing, 0, 0, True, True) AndAlso objDaily.Accounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
 
                         Me.Particulars = "Transfer to HO"
                         Me.LedgerNumber = objDaily.Accounts.Ledger
@@ -109,9 +109,8 @@ Partial Public Class bFriTrans
                         ' account taken from the row.
                         Me.Particulars = "Transfer from " & r("Acno")
                         Me.Acno = CodeHO
-                        ' If the head office account is not found, the branch leg above has
-                        ' already posted, and this row gets no head office leg and no remittance
-                        ' record.
+                        ' The head office account was found before the branch leg posted, so
+                        ' this reloads it for the head office leg and the remittance record.
                         If objDaily.Accounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
                             Me.CreditDebit = 3
                             Me.Schdl = 0
