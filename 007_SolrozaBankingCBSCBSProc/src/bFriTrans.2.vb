@@ -141,11 +141,14 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
 
                                     Me.DailyTransaction()
                                     ' The contra number is read from the record loaded for
-                                    ' acnoe(rCnt), so no second lookup is made before the second
-                                    ' entry.
+                                    ' acnoe(rCnt), and the contra record is then loaded for the
+                                    ' second entry's ledger.
                                     Me.Acno = Me.objDaily.Accounts.GLPL.contraacno
 
                                     Me.Particulars = "OD Bal Transfer from " & Me.objDaily.Accounts.GLPL.AcNo
+                                    If Me.objDaily.Accounts.GetRecord(Me.Acno) Then
+                                        Me.LedgerNumber = Me.objDaily.Accounts.Ledger
+                                    End If
                                     Me.CreditDebit = 3
 
                                     Me.DailyTransaction()
@@ -327,7 +330,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
                 AmtRpprch = rsRow("AmtRprch")
 
                 Select Case Me.Rvrs
-                    Case "Y", "WPY"
+                    Case "Y"
                     Case "WPY"
                         AmtIss = AmtIss - AmtIpprch
                         AmtRel = AmtRel - AmtRpprch
@@ -470,7 +473,7 @@ Partial Public Class bFriTrans : Inherits BusinessCommon
                 AmtRpprch = rsRow("AmtRprch")
 
                 Select Case Me.Rvrs
-                    Case "Y", "WPY"
+                    Case "Y"
                     Case "WPY"
                         AmtIss = AmtIss - AmtIpprch
                         AmtRel = AmtRel - AmtRpprch
