@@ -147,6 +147,7 @@ Partial Public Class bFriTrans
                         dblFDSweepReceivable = .AccountType.ChargeReceivedAccount
                         ' A sweep charge is computed only when the account type names a
                         ' charge-received account.
+                        decReverseSweepAmount = 0
                         If Not dblFDSweepReceivable = 0 Then
                             decReverseSweepAmount = objChargeCalc.SweepCharges(CDbl(drDepositMain("Acno")), "R", dblFDSweepReceivable)
                         End If
@@ -243,6 +244,7 @@ Partial Public Class bFriTrans
                                         blnResult = objDaily.InsertUpdateRecord(DataUpdateEnum.Insert)
                                         objDaily.isForSafixReversal = True
                                         blnResult = objDaily.SaveDepositTransaction(0, False, 0)
+                                        objDaily.Amount = decAmount
                                     End If
                                     ' The text is built from the deposit before Acno switches to
                                     ' the savings account being credited.
@@ -439,8 +441,9 @@ Partial Public Class bFriTrans
                                 n = 1
                             Loop
                             ' The value set inside the loop is replaced here by due minus
-                            ' recovered, using whatever the loop changed.
+                            ' recovered, using whatever the loop changed, and floored at zero again.
                             OD = m - overduee
+                            If OD < 0 Or objAccounts.AccountMaster.ClearBalance + objAccounts.AccountMaster.PendingClg > 0 Or .DueInstalment = 0 Then OD = 0
                             ' With a zero instalment amount, PaidInstalment is left as loaded,
                             ' which avoids dividing by zero.
                             If (.InstalmentAmount <> 0) Then
