@@ -324,6 +324,7 @@ Cont:
         Dim TmpBondRec As bBondControl
         Try
             objFriTrans = New dFriTrans
+            objDaily = New bDailyTransactions
             rsMain = objFriTrans.GetBondPayment
             TrnType = EnumTranType.Contra
 
@@ -345,14 +346,14 @@ Cont:
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.RBIRecvGLAcNo
                         CreditDebit = TransactionNatureEnum.Debit
-                        Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Payment "
+                        Particulars = "Dr total of " & TmpAcType.AlphaCode() & " For Bond Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
                         'Bond Gl A/c No.
                         Acno = TmpBondRec.HoGLAcNo
                         CreditDebit = TransactionNatureEnum.Credit
-                        Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Payment "
+                        Particulars = "Cr total of " & TmpAcType.AlphaCode() & " For Bond Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
                     End If
@@ -376,6 +377,7 @@ Cont:
         Dim TmpBondRec As bBondControl
         Try
             objFriTrans = New dFriTrans
+            objDaily = New bDailyTransactions
             rsMain = objFriTrans.GetBondIssueAmount
             TrnType = EnumTranType.Contra
 
@@ -395,14 +397,14 @@ Cont:
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.HoGLAcNo
                         CreditDebit = TransactionNatureEnum.Debit
-                        Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Issue Amount"
+                        Particulars = "Dr total of " & TmpAcType.AlphaCode() & " For Bond Issue Amount"
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
                         'Acno = RBIRecv Gl A/c No.
                         Acno = TmpBondRec.RBIRecvGLAcNo
                         CreditDebit = TransactionNatureEnum.Credit
-                        Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Issue Amount"
+                        Particulars = "Cr total of " & TmpAcType.AlphaCode() & " For Bond Issue Amount"
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
                     End If
@@ -425,6 +427,7 @@ Cont:
         Dim TmpBondRec As bBondControl
         Try
             objFriTrans = New dFriTrans
+            objDaily = New bDailyTransactions
             rsMain = objFriTrans.GetBondIntPaidAmount
             TrnType = EnumTranType.Contra
 
@@ -444,7 +447,7 @@ Cont:
                         BranchCode = dr("BranchCode")
                         Acno = TmpBondRec.RBIRecvGLAcNo
                         CreditDebit = TransactionNatureEnum.Debit
-                        Particulars = "Dr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Int. Payment "
+                        Particulars = "Dr total of " & TmpAcType.AlphaCode() & " For Bond Int. Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
 
@@ -452,7 +455,7 @@ Cont:
                         'Acno = bank HO currency cr total
                         Acno = TmpBondRec.HoGLAcNo
                         CreditDebit = TransactionNatureEnum.Credit
-                        Particulars = "Cr total of " & objDaily.Accounts.AccountType.AlphaCode() & " For Bond Int. Payment "
+                        Particulars = "Cr total of " & TmpAcType.AlphaCode() & " For Bond Int. Payment "
                         Amount = CDec(dr("Amount"))
                         DailyTransaction()
                     End If
@@ -593,8 +596,12 @@ Cont:
                         ' the credit leg below go in under the same numbers as this debit.
                         FritransBatch = .ScrollID
                         lngSpanNo = .TDBatchNumber
+                    End With
+                    objbanking.Dispose()
 
-                        objbanking = New bDailyTransactions()
+                    objbanking = New bDailyTransactions()
+                    With objbanking
+                        .InitTrn()
                         'trnsfer to account
                         Acno = CLng(dr("toacno"))
                         CreditDebit = TransactionNatureEnum.Credit
@@ -630,6 +637,8 @@ Cont:
                         .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     End With
+                    objbanking.Dispose()
+                    objbanking = Nothing
                     dtInsert = udtSweepInRec.NewRow
                     ' Each returned row holds the ScrollID of the row's debit leg and the branch
                     ' both legs were posted in, one row per sweep record.
