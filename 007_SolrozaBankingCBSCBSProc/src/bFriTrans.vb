@@ -143,9 +143,9 @@ Partial Public Class bFriTrans
                     ' 6 with DrSchdl on CodeDD and code 3 with CrSchdl on CodeHO. A net of -150
                     ' posts 150 with codes and schedules swapped.
                     NetAmount = objDaily.Accounts.OpeningBalance + Amount1 - Amount2
-                    ' A zero net amount ends the whole run and returns False, so branches in later
-                    ' rows get no entries.
-                    If NetAmount = 0 Then Exit Function
+                    ' A zero net amount posts nothing for this branch row; later rows still get
+                    ' their entries.
+                    If NetAmount = 0 Then Continue For
                     Particulars = "H.Y.End DD2IBTA(HO)"
                     TrnType = 3
                     Acno = CodeDD
@@ -209,7 +209,7 @@ Partial Public Class bFriTrans
                 .AcType = Me(Acno)
                 .BranchCode = BranchCode
                 .TrnDate = WorkingDate
-                If IsDBNull(ValueDate) Then    'Maturity Date
+                If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then    'Maturity Date
                     .ValueDate = .TrnDate
                 Else
                     .ValueDate = ValueDate
@@ -535,6 +535,8 @@ Next_n1:
 
             rsMain = objFriTrans.DDMTTT2HO
             TrnType = 3
+            RemBranchCode = RemBranch
+            AdviceNo = AdNo
 
             With rsMain
 
@@ -580,9 +582,8 @@ Next_n1:
 
                                     Schdl = Val(txtCrSchdl)
                                 End If
-                                ' These are set only before the head-office leg. The account leg
-                                ' above carries whatever RemBranchCode and AdviceNo the fields
-                                ' held from the previous posting.
+                                ' These are also set before the loop, so the account leg above
+                                ' carries the given RemBranchCode and AdviceNo as well.
                                 RemBranchCode = RemBranch
                                 AdviceNo = AdNo
                                 DailyTransaction()
