@@ -809,9 +809,9 @@ ERR_Renamed:
             ' below and rethrown through LANVOVEXError. The default pDate of #12:00:00 AM# is the Date
             ' type's default value and is passed on unchanged.
             If dbFriday.getPrintCashBalances(CDate(WorkingDate), mbranchcode, arrBalances, arrDate, Currencycode, pDate) = False Then
-                ' On this failure path strErr is set to an empty string, not copied from the data
-                ' layer. Callers get False with no message.
-                strError = ""
+                ' On this failure path strErr is copied from the data layer, so callers get False
+                ' with its message.
+                strError = dbFriday.strErr
                 GoTo ERR_Renamed
             Else
                 getPrintCashBalances = True
