@@ -239,8 +239,7 @@ Public Class bFrozenLimit
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             ' Cancel marking applies only to a plain save. A pass or reject sets blnPass or
-            ' blnReject, and nothing here clears them, so later saves on the same instance skip
-            ' this block.
+            ' blnReject for its own save, and they are cleared below once this check is done.
             If blnPass = False And blnReject = False Then
                 If MarkForCancel = True Then
                     ' Status 9 marks the entry for cancel. Authorised is set back to 0 so the
@@ -249,6 +248,8 @@ Public Class bFrozenLimit
                     Authorised = 0
                 End If
             End If
+            blnPass = False
+            blnReject = False
             FillRs()
             blnSuccess = dFrozenLimit.InsertUpdateRecord(rsMain)
 
@@ -387,6 +388,7 @@ Public Class bFrozenLimit
         Dim rsTemp As New DataTable
         Try
             IsValidMain = True
+            ErrorStr = ""
             bAccounts = New bAccounts
             bLimitAccount = New bLimitAccount
             dFrozenLimit = New dFrozenLimit
