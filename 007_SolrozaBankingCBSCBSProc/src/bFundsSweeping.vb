@@ -298,12 +298,13 @@ Public Class bFundsSweeping
     Public Function IsValid() As Boolean
         Try
             IsValid = True
+            ErrorStr = ""
             Dim vworkingdate
             vworkingdate = FetchWorkingDate(BranchCode)
             'A few compulsory fields ...
             If SourceAcno = 0 Then
-                ' Only this message assigns ErrorStr. Every other check appends, so text left from
-                ' an earlier call remains ahead of new messages.
+                ' Only this message assigns ErrorStr. Every other check appends, and ErrorStr is
+                ' cleared at the start of each call.
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0690") & "|"
                 Return False
             Else
