@@ -269,10 +269,12 @@ Public Class bFxPolicyParameter
 
             Else
                 ' Every mode other than edit takes the add path and appends a new row to the table
-                ' that was read.
+                ' that was read when it holds no row yet; otherwise row 0 is written.
                 Me.rsMain = dbFxPolicyParameter.GetRecord
-                Dim DR As DataRow = Me.rsMain.NewRow
-                Me.rsMain.Rows.Add(DR)
+                If Me.rsMain.Rows.Count = 0 Then
+                    Dim DR As DataRow = Me.rsMain.NewRow
+                    Me.rsMain.Rows.Add(DR)
+                End If
             End If
 
             Me.FillRs()
@@ -406,7 +408,7 @@ Public Class bFxPolicyParameter
                 ' the other is "".
                 If oDateOfEntry & "" <> Me.EntryDate & "" Then
                     CHANGED = True
-                    bchangehistory.AddChanges(oAType, oANumber, "FXPolicyParameter", "EntryDate", CStr(oDateOfEntry), "Old EntryDate: " & oDateOfEntry, CStr(Me.EntryDate), "New EntryDate: " & Me.EntryDate, 0, 0, oEffectiveDate, CInt(Me.Entry_Operator), 0, 0, 0, System.DBNull.Value, cUpdateIndicator, 0, 0, Nothing)
+                    bchangehistory.AddChanges(oAType, oANumber, "FXPolicyParameter", "EntryDate", oDateOfEntry & "", "Old EntryDate: " & oDateOfEntry, Me.EntryDate & "", "New EntryDate: " & Me.EntryDate, 0, 0, oEffectiveDate, CInt(Me.Entry_Operator), 0, 0, 0, System.DBNull.Value, cUpdateIndicator, 0, 0, Nothing)
                 End If
 
                 If lngOldStatus <> Me.Status Then
