@@ -90,9 +90,10 @@ Public Class bGoldRate
             ' a row is added.
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
-                GetRecord((EffectiveDate), Nothing)
+                rsMain = objGoldRate.GetRecord(CDate(EffectiveDate), "", Nothing)
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             FillRs()
