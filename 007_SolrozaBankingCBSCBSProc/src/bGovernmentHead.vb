@@ -192,18 +192,18 @@ Public Class bGovernmentHead : Inherits BusinessCommon
         Try
             dGovernmentHead = New Solroza.Banking.CBS.CBSData.dGovernmentHead
 
-            ' A table is loaded only when none is held, using the current Code. GetRecord replaces
-            ' rsMain with whatever the data layer returns, so the empty table made here does not
-            ' survive that call.
+            ' A table is loaded only when none is held, using the current Code. The data layer's
+            ' result replaces rsMain, so the empty table made here does not survive that call.
+            ' The properties are not refilled here, so the caller's values are kept.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(Code, Nothing)
+                rsMain = dGovernmentHead.GetRecord(Code, "", Nothing)
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim udtMain As DataRow
                 udtMain = rsMain.NewRow
-                rsMain.Rows.Add(udtMain)
+                rsMain.Rows.InsertAt(udtMain, 0)
             End If
 
             If UpdateMode = DataUpdateEnum.Update Then
