@@ -179,14 +179,15 @@ Public Class bGovernmentSubHead
         Dim bResult As Boolean
         Try
             daTemp = New dGovernmentSubHead
-            ' With nothing loaded, the stored record for Code is fetched first. GetRecord replaces
-            ' rsMain with the table the data layer returns.
+            ' With nothing loaded, the stored record for Code is fetched first. rsMain is replaced
+            ' with the table the data layer returns, and the properties keep the caller's values.
             If rsMain Is Nothing Then
                 rsMain = New System.Data.DataTable
-                GetRecord(Code)
+                rsMain = daTemp.GetRecord(Code, "")
             End If
             If UpdateMode = 1 Then
                 'Insert
+                rsMain.Rows.Clear()
                 Dim rowNew As DataRow = rsMain.NewRow()
                 rsMain.Rows.Add(rowNew)
             End If
