@@ -75,20 +75,20 @@ Partial Public Class bGuaranteeIssue
             ' description. Readers of the history must treat "" as no date, not as a parse
             ' failure.
             If Not IsDateNull(LastRow("EffectiveDate")) AndAlso Not IsDateNull(EffectiveDate) Then
-                objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "EffectiveDate", CStr(LastRow("EffectiveDate")), "Old Effective Date: " & LastRow("EffectiveDate"), CStr(EffectiveDate), "New Effective Date: " & EffectiveDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
+                If CDate(LastRow("EffectiveDate")) <> CDate(EffectiveDate) Then objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "EffectiveDate", CStr(LastRow("EffectiveDate")), "Old Effective Date: " & LastRow("EffectiveDate"), CStr(EffectiveDate), "New Effective Date: " & EffectiveDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             ElseIf Not IsDateNull(EffectiveDate) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "EffectiveDate", "", "Old Effective Date: ", CStr(EffectiveDate), "New Effective Date: " & EffectiveDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
-            Else
+            ElseIf Not IsDateNull(LastRow("EffectiveDate")) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "EffectiveDate", "", "Old Effective Date: " & LastRow("EffectiveDate"), "", "New Effective Date: ", AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             End If
 
             ' Same three-way handling as the effective date. The branch is chosen by whether the
-            ' old and new dates are missing, not by a comparison of their values.
+            ' old and new dates are missing, and an entry is written only when the values differ.
             If Not IsDateNull(LastRow("ExpiryDate")) AndAlso Not IsDateNull(ExpiryDate) Then
-                objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ExpiryDate", CStr(LastRow("ExpiryDate")), "Old Expiry Date: " & LastRow("ExpiryDate"), CStr(ExpiryDate), "New Expiry Date: " & ExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
+                If CDate(LastRow("ExpiryDate")) <> CDate(ExpiryDate) Then objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ExpiryDate", CStr(LastRow("ExpiryDate")), "Old Expiry Date: " & LastRow("ExpiryDate"), CStr(ExpiryDate), "New Expiry Date: " & ExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             ElseIf Not IsDateNull(ExpiryDate) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ExpiryDate", "", "Old Expiry Date: ", CStr(ExpiryDate), "New Expiry Date: " & ExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
-            Else
+            ElseIf Not IsDateNull(LastRow("ExpiryDate")) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ExpiryDate", "", "Old Expiry Date: " & LastRow("ExpiryDate"), "", "New Expiry Date: ", AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             End If
 
@@ -100,10 +100,10 @@ Partial Public Class bGuaranteeIssue
             End If
             ' Same three-way handling as the effective date.
             If Not IsDateNull(LastRow("ClaimExpiryDate")) AndAlso Not IsDateNull(ClaimExpiryDate) Then
-                objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ClaimExpiryDate", CStr(LastRow("ClaimExpiryDate")), "Old ClaimExpiry Date: " & LastRow("ClaimExpiryDate"), CStr(ClaimExpiryDate), "New ClaimExpiry Date: " & ClaimExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
+                If CDate(LastRow("ClaimExpiryDate")) <> CDate(ClaimExpiryDate) Then objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ClaimExpiryDate", CStr(LastRow("ClaimExpiryDate")), "Old ClaimExpiry Date: " & LastRow("ClaimExpiryDate"), CStr(ClaimExpiryDate), "New ClaimExpiry Date: " & ClaimExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             ElseIf Not IsDateNull(ClaimExpiryDate) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ClaimExpiryDate", "", "Old ClaimExpiry Date: ", CStr(ClaimExpiryDate), "New ClaimExpiry Date: " & ClaimExpiryDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
-            Else
+            ElseIf Not IsDateNull(LastRow("ClaimExpiryDate")) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "ClaimExpiryDate", "", "Old ClaimExpiry Date: " & LastRow("ClaimExpiryDate"), "", "New ClaimExpiry Date: ", AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             End If
 
@@ -134,10 +134,10 @@ Partial Public Class bGuaranteeIssue
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "OtherBankGntNo", LastRow("OtherBankGntNo").ToString, "Other Bank Guarantee No (Old): " & LastRow("OtherBankGntNo").ToString, OtherBankGntNo, "Other Bank Guarantee No (New): " & OtherBankGntNo, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             End If
             If Not IsDateNull(LastRow("OtherBankIssueDate")) AndAlso Not IsDateNull(OtherBankIssueDate) Then
-                objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "OtherBankIssueDate", CStr(LastRow("OtherBankIssueDate")), "Old ClaimExpiry Date: " & LastRow("OtherBankIssueDate"), CStr(OtherBankIssueDate), "New ClaimExpiry Date: " & OtherBankIssueDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
+                If CDate(LastRow("OtherBankIssueDate")) <> CDate(OtherBankIssueDate) Then objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "OtherBankIssueDate", CStr(LastRow("OtherBankIssueDate")), "Old ClaimExpiry Date: " & LastRow("OtherBankIssueDate"), CStr(OtherBankIssueDate), "New ClaimExpiry Date: " & OtherBankIssueDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             ElseIf Not IsDateNull(OtherBankIssueDate) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "OtherBankIssueDate", "", "Old ClaimExpiry Date: ", CStr(OtherBankIssueDate), "New ClaimExpiry Date: " & OtherBankIssueDate, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
-            Else
+            ElseIf Not IsDateNull(LastRow("OtherBankIssueDate")) Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "OtherBankIssueDate", "", "Old ClaimExpiry Date: " & LastRow("OtherBankIssueDate"), "", "New ClaimExpiry Date: ", AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, Nothing, Nothing)
             End If
             If LastRow("OtherBankRemarks").ToString <> OtherBankRemarks Then
@@ -149,7 +149,7 @@ Partial Public Class bGuaranteeIssue
             If Val(LastRow("Status") & "") <> Status Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "Status", Val(LastRow("Status") & ""), "Status(Old): " & Val(LastRow("Status") & ""), Status, "Status(New): " & Status, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, 1, Nothing)
             End If
-            If Val(LastRow("Status") & "") <> Status Then
+            If Val(LastRow("Authorised") & "") <> Authorised Then
                 objCh.AddChanges(BranchCode, TID, "GuaranteeIssue", "Authorised", Val(LastRow("Authorised") & ""), "Authorised(Old): " & Val(LastRow("Authorised") & ""), Authorised, "Authorised(New): " & Authorised, AcNo, 0, newdate, Operator_Renamed, 0, 0, 0, DBNull.Value, AcNo, GuaranteeNo, 1, Nothing)
             End If
 
