@@ -149,7 +149,7 @@ Public Class bGuardian
                 ' the row is added.
                 Call GetRecord(mvarBranchCode, 0)
 
-                rsMain.Rows.Add(rsMain)
+                rsMain.Rows.Add(rsMain.NewRow())
             End If
 
             ' FillRs writes into Rows(0), so rsMain must already hold a row. For an update, that
