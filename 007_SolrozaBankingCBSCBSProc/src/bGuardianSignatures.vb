@@ -380,10 +380,9 @@ Public Class bGuardianSignatures
                 mvarAddress1 = CStr(IIf(IsDBNull(.Item("Address1")), "", .Item("Address1")))
                 mvarAddress2 = CStr(IIf(IsDBNull(.Item("Address2")), "", .Item("Address2")))
                 mvarAddress3 = CStr(IIf(IsDBNull(.Item("Address3")), "", .Item("Address3")))
-                ' When photo or sign is null, the field keeps whatever an earlier load left in it
-                ' instead of being cleared.
-                If Not IsDBNull(rsMain.Rows(0).Item("photo")) Then mvarPhoto = .Item("photo")
-                If Not IsDBNull(rsMain.Rows(0).Item("sign")) Then mvarSign = .Item("sign")
+                ' When photo or sign is null, the field is cleared to Nothing.
+                If Not IsDBNull(rsMain.Rows(0).Item("photo")) Then mvarPhoto = .Item("photo") Else mvarPhoto = Nothing
+                If Not IsDBNull(rsMain.Rows(0).Item("sign")) Then mvarSign = .Item("sign") Else mvarSign = Nothing
                 mvarOperator = CInt(IIf(IsDBNull(.Item("Operator")), 0, .Item("Operator")))
                 mvarEntryTime = GetDateFromDB(.Item("EntryTime"))
                 mvarEntryNode = CInt(IIf(IsDBNull(.Item("EntryNode")), 0, .Item("EntryNode")))
@@ -593,8 +592,7 @@ Public Class bGuardianSignatures
                         RecordChanges = True
                     End If
 
-                    If IsDateNull(BirthDate) = True AndAlso IsDateNull(BirthDate) = False Then
-                        mvarBirthDate = ""
+                    If GetDateFromDB(.Rows(0).Item("BirthDate")) <> BirthDate Then
                         bHist.AddChanges(bCust.BranchCode, lHistory, sModule, "BirthDate", CStr(IIf(IsDBNull(.Rows(0).Item("BirthDate")), "", .Rows(0).Item("BirthDate"))), CStr("Old  BirthDate:" & IIf(IsDBNull(.Rows(0).Item("BirthDate")), "", .Rows(0).Item("BirthDate"))), CStr(BirthDate), "New  EmployerAdd1:" & BirthDate, mvarCustNoMinor, 0, pBusDate, bCust.CorrectionOpr, 0, 0, 0, System.DBNull.Value, mvarCustNoMinor, 0, Nothing, Nothing)
 
                         RecordChanges = True
@@ -627,15 +625,13 @@ Public Class bGuardianSignatures
                         RecordChanges = True
                     End If
 
-                    If IsDateNull(PassportIssueDate) = True AndAlso IsDateNull(PassportIssueDate) = False Then
-                        mvarPassportIssueDate = ""
+                    If GetDateFromDB(.Rows(0).Item("PassportIssueDate")) <> PassportIssueDate Then
                         bHist.AddChanges(bCust.BranchCode, lHistory, sModule, "PassportIssueDate", CStr(IIf(IsDBNull(.Rows(0).Item("PassportIssueDate")), "", .Rows(0).Item("PassportIssueDate"))), CStr("Old  PassportIssueDate:" & IIf(IsDBNull(.Rows(0).Item("PassportIssueDate")), "", .Rows(0).Item("PassportIssueDate"))), CStr(PassportIssueDate), "New  PassportIssueDate:" & PassportIssueDate, mvarCustNoMinor, 0, pBusDate, bCust.CorrectionOpr, 0, 0, 0, System.DBNull.Value, mvarCustNoMinor, 0, Nothing, Nothing)
 
                         RecordChanges = True
                     End If
 
-                    If IsDateNull(PassportExpireDate) = True AndAlso IsDateNull(PassportExpireDate) = False Then
-                        mvarExpiryDate = ""
+                    If GetDateFromDB(.Rows(0).Item("PassportExpiryDate")) <> PassportExpireDate Then
                         bHist.AddChanges(bCust.BranchCode, lHistory, sModule, "PassportExpiryDate", CStr(IIf(IsDBNull(.Rows(0).Item("PassportExpiryDate")), "", .Rows(0).Item("PassportExpiryDate"))), CStr("Old  PassportExpiryDate:" & IIf(IsDBNull(.Rows(0).Item("PassportExpiryDate")), "", .Rows(0).Item("PassportExpiryDate"))), CStr(PassportExpireDate), "New  PassportExpiryDate:" & PassportExpireDate, mvarCustNoMinor, 0, pBusDate, bCust.CorrectionOpr, 0, 0, 0, System.DBNull.Value, mvarCustNoMinor, 0, Nothing, Nothing)
 
                         RecordChanges = True
@@ -662,15 +658,13 @@ Public Class bGuardianSignatures
                         RecordChanges = True
                     End If
 
-                    If IsDateNull(CitizenIdIssueDate) = True AndAlso IsDateNull(CitizenIdIssueDate) = False Then
-                        mvarCitizenIdIssueDate = ""
+                    If GetDateFromDB(.Rows(0).Item("CitizenIdIssueDate")) <> CitizenIdIssueDate Then
                         bHist.AddChanges(bCust.BranchCode, lHistory, sModule, "CitizenIdIssueDate", CStr(IIf(IsDBNull(.Rows(0).Item("CitizenIdIssueDate")), "", .Rows(0).Item("CitizenIdIssueDate"))), CStr("Old  CitizenIdIssueDate:" & IIf(IsDBNull(.Rows(0).Item("CitizenIdIssueDate")), "", .Rows(0).Item("CitizenIdIssueDate"))), CStr(CitizenIdIssueDate), "New  CitizenIdIssueDate:" & CitizenIdIssueDate, mvarCustNoMinor, 0, pBusDate, bCust.CorrectionOpr, 0, 0, 0, System.DBNull.Value, mvarCustNoMinor, 0, Nothing, Nothing)
 
                         RecordChanges = True
                     End If
 
-                    If IsDateNull(CitizenIdExpiryDate) = True AndAlso IsDateNull(CitizenIdExpiryDate) = False Then
-                        mvarExpiryDate = ""
+                    If GetDateFromDB(.Rows(0).Item("CitizenIdExpiryDate")) <> CitizenIdExpiryDate Then
                         bHist.AddChanges(bCust.BranchCode, lHistory, sModule, "CitizenIdExpiryDate", CStr(IIf(IsDBNull(.Rows(0).Item("CitizenIdExpiryDate")), "", .Rows(0).Item("CitizenIdExpiryDate"))), CStr("Old  CitizenIdExpiryDate:" & IIf(IsDBNull(.Rows(0).Item("CitizenIdExpiryDate")), "", .Rows(0).Item("CitizenIdExpiryDate"))), CStr(CitizenIdExpiryDate), "New  OwnerShipType:" & CitizenIdExpiryDate, mvarCustNoMinor, 0, pBusDate, bCust.CorrectionOpr, 0, 0, 0, System.DBNull.Value, mvarCustNoMinor, 0, Nothing, Nothing)
 
                         RecordChanges = True
