@@ -139,13 +139,14 @@ Public Class bHajSlabParameter
         Try
             Dim d As New dHajSlabParameter
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
-                ' The appended row is only the one saved when no slab exists yet for this
-                ' currency and type. Otherwise FillProperties replaces the properties with the
-                ' stored values, and FillRs, which always writes Rows(0), fills the existing
-                ' row.
-                GetRecord(Currency, HajType)
-                dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                ' A row is appended only when no slab exists yet for this currency and type.
+                ' Otherwise FillRs, which always writes Rows(0), puts the entered values into
+                ' the existing row.
+                rsMain = d.GetRecord(Currency, HajType)
+                If rsMain.Rows.Count = 0 Then
+                    dr = rsMain.NewRow
+                    rsMain.Rows.Add(dr)
+                End If
             End If
 
             FillRs()
