@@ -230,7 +230,7 @@ Public Class bHajTransaction
         With rsMain
             Auto = IIf(IsDBNull(.Rows(0).Item("Auto")), DBNull.Value, .Rows(0).Item("Auto"))
             TrnDate = IIf(IsDBNull(.Rows(0).Item("TrnDate")), DBNull.Value, .Rows(0).Item("TrnDate"))
-            BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), DBNull.Value, .Rows(0).Item("BranchCode"))
+            BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
             AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo"))
             Particulars = IIf(IsDBNull(.Rows(0).Item("Particulars")), "", .Rows(0).Item("Particulars"))
             Me.mOperator = IIf(IsDBNull(.Rows(0).Item("Operator")), 0, .Rows(0).Item("Operator"))
