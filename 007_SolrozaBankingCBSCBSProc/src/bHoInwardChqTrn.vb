@@ -335,6 +335,21 @@ Public Class bHoInwardChqTrn
                 ' the data layer still carries the row in that state.
                 rsMain.Rows(0).Delete()
                 blnSuccess = objInwChkTrn.InsertUpdateRecord(rsMain)
+                If blnSuccess AndAlso BranchCode > 0 AndAlso objBchkBookSum.GetRecord(BranchCode) Then
+                    Select Case Pages
+                        Case CSTPAGE10
+                            objBchkBookSum.Pages10 = objBchkBookSum.Pages10 - NoofBooks
+                        Case CSTPAGE20
+                            objBchkBookSum.Pages20 = objBchkBookSum.Pages20 - NoofBooks
+                        Case CSTPAGE25
+                            objBchkBookSum.Pages25 = objBchkBookSum.Pages25 - NoofBooks
+                        Case CSTPAGE50
+                            objBchkBookSum.Pages50 = objBchkBookSum.Pages50 - NoofBooks
+                        Case CSTPAGE100
+                            objBchkBookSum.Pages100 = objBchkBookSum.Pages100 - NoofBooks
+                    End Select
+                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                End If
             ElseIf intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                 'this is to issue the cheque Book to branch
                 intStartPage = StartNo
@@ -417,14 +432,14 @@ Public Class bHoInwardChqTrn
                 End If
             End If
 
-            ' With BranchCode 0 and no branch required, the ElseIf still looks up branch 0 through
+            ' With BranchCode 0 and no branch required, no branch is looked up through
             ' isValidBranch.
             If BranchCode = 0 And blnIsBrInputReqd = True Then
                 isValidGeneral = False
                 ' Assigns rather than appends, so this clears any earlier text. Later messages
                 ' append, each ending in "|".
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0773") & "|"
-            ElseIf isValidBranch(BranchCode) = False Then
+            ElseIf BranchCode <> 0 AndAlso isValidBranch(BranchCode) = False Then
                 isValidGeneral = False
             End If
 
