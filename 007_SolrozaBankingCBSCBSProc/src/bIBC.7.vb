@@ -133,8 +133,8 @@ Partial Public Class bibc
             ' A validate-only pass runs first (mOnlyValidate True), so both legs are checked
             ' by IsValid before the LC master is touched. Only after
             ' UpdateLCRemAmountForCancellation succeeds are the same two legs inserted.
-            ' Messages from either pass collect in mErrorStr, which stays local to this
-            ' method.
+            ' Messages from either pass collect in mErrorStr and are added to ErrorStr when
+            ' a pass fails.
             Dim pRemarks As String = "Lc Reversal Voucher Against Bill Cancellation For Bill Type :" & ibctypeName & " Bill No : " & billnumber & " Bill Year : " & ibcyear
             'Generating Reversal Voucher
             If CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), True, Supervisor, pTerminalId, mErrorStr) Then
@@ -145,9 +145,11 @@ Partial Public Class bibc
                 'Reversal Validation Completed
                 If CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, mErrorStr) Then
                 Else
+                    ErrorStr = ErrorStr & mErrorStr
                     Return False
                 End If
             Else
+                ErrorStr = ErrorStr & mErrorStr
                 Return False
             End If
             Return True
@@ -217,9 +219,11 @@ Partial Public Class bibc
                 'Reversal Validation Completed
                 If VoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLCData1.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, mErrorStr) Then
                 Else
+                    ErrorStr = ErrorStr & mErrorStr
                     Return False
                 End If
             Else
+                ErrorStr = ErrorStr & mErrorStr
                 Return False
             End If
             Return True
@@ -307,7 +311,10 @@ Partial Public Class bibc
                 End If
                 If .IsValid() Then
                     If Not mOnlyValidate Then
-                        .InsertUpdateRecord(DataUpdateEnum.Insert)
+                        If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                            mErrorStr = mErrorStr + .ErrorStr
+                            Return False
+                        End If
                         If mTDBatchNumber = 0 Then
                             mTDBatchNumber = .TDBatchNumber
                         End If
@@ -374,9 +381,9 @@ Partial Public Class bibc
 
                 If Me.Status = IBCStatusEnum.Cancelled Then
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1421") & "|"
+                    Return pStr
                 Else
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1422") & "|"
-                    Return pStr
                 End If
 
                 If Me.isChqReturned = 1 Then
@@ -394,7 +401,7 @@ Partial Public Class bibc
                 End If
 
                 If Me.isChqCanceled Then
-                    pStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0903")
+                    pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0903")
                     If Me.isChqCanceledAuthorised = 1 Then
                         pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0904")
                     End If
@@ -402,9 +409,9 @@ Partial Public Class bibc
                 End If
 
                 If Me.isChqRealised = 1 Then
-                    ' Here the "|" comes before the realisation date, so the date appears at
-                    ' the start of the next entry.
-                    pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1425") & "|" & " - " & Me.realisedate
+                    ' The realisation date follows " - ", and the entry ends in "|" like the
+                    ' others.
+                    pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1425") & " - " & Me.realisedate & "|"
                 Else
                     pStr = pStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1426") & "|"
                     Return pStr
