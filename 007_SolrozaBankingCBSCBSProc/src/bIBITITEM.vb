@@ -41,8 +41,8 @@ Public Class bIBITITEM
         With rsMain
             ' FillProperties reads only the first row, so callers must make sure a row exists.
             ' Code is never read back from the row.
-            AlphaCode = IIf(IsDBNull(.Rows(0)("AlphaCode")), DBNull.Value, .Rows(0)("AlphaCode"))
-            Descr = IIf(IsDBNull(.Rows(0)("Descr")), DBNull.Value, .Rows(0)("Descr"))
+            AlphaCode = IIf(IsDBNull(.Rows(0)("AlphaCode")), "", .Rows(0)("AlphaCode"))
+            Descr = IIf(IsDBNull(.Rows(0)("Descr")), "", .Rows(0)("Descr"))
         End With
     End Sub
     Private Sub FillRs()
