@@ -746,6 +746,7 @@ Public Class bIBITTransactions : Inherits BusinessCommon
                     .AuthorisationNode = pEntryNode
                     .VoucherType = mvarRVoucherType
                     .VoucherTakenFrom = mvarRVoucherTakenFrom
+                    .Authorised = 1
                     .TrnProcessType = TransProcessEnum.CBSClearing
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         oLastTrnSrl = .TrnAuto

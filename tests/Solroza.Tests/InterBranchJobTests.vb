@@ -117,11 +117,11 @@ Public Class InterBranchJobTests
         Assert.Equal(1S, done.Authorised)
         Assert.Equal(1S, done.RAuthorised)
         Assert.True(done.OScrollID > 0 AndAlso done.RScrollID > 0)
-        ' B's answering legs are written unpassed (GenerateVoucher sets no Authorised on that side):
-        ' they wait for their pass and move nothing yet.
-        Assert.Equal(2, Rows("select auto from dailytransactions where authorised = 0 and branchcode = " & BrB & " and scrollid = " & done.RScrollID).Rows.Count)
-        Assert.Equal(glB0, Balance(GlB, True))
-        Assert.Equal(ibitB0, Balance(IbitB, True))
+        ' B's answering legs are posted authorised at that pass, like A's: its head debited, its
+        ' IBIT account credited.
+        Assert.Equal(2, Rows("select auto from dailytransactions where authorised = 1 and branchcode = " & BrB & " and scrollid = " & done.RScrollID).Rows.Count)
+        Assert.Equal(glB0 - 500D, Balance(GlB, True))
+        Assert.Equal(ibitB0 + 500D, Balance(IbitB, True))
         ' Each branch numbers its own vouchers of the day from BranchCode * 100000 + 1.
         For Each leg As DataRow In Rows("select auto, branchcode from dailytransactions where trndate = '2026-12-14' and branchcode in (" & BrA & "," & BrB & ")").Rows
             Assert.Equal(CInt(leg("branchcode")), CInt(leg("auto")) \ 100000)
