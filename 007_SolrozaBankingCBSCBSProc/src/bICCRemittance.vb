@@ -803,7 +803,6 @@ Partial Public Class bICCRemittance
                             InsertUpdateRecord = fMarkICCIBCRecRevoke(BranchCode, BatchNo, mvarWorkingDate)
                         End If
                     End If
-                    InsertUpdateRecord = True
                     Exit Function
                 End If
 
