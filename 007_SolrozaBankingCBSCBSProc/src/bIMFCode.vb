@@ -103,7 +103,7 @@ Public Class bIMFCode
                     drMain = rsMain.Rows(0)
                     drMain.Item("Code") = IIf(Code = "", System.DBNull.Value, Code)
                     drMain.Item("Descr") = IIf(Descr = "", System.DBNull.Value, Descr)
-                    drMain.Item("LangId") = IIf(strCultureName = "", System.DBNull.Value, strCultureName)
+                    drMain.Item("LangId") = IIf(LangId = "", System.DBNull.Value, LangId)
                     drMain.Item("brlf") = IIf(brlf = "", System.DBNull.Value, brlf)
 
                 End If
