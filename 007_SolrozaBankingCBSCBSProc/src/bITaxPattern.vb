@@ -425,9 +425,8 @@ Public Class bITaxPattern
                 End If
 
             End If
-            ' Returns True whenever no exception is thrown, including when no row exists for
-            ' StDate or when either save returns False.
-            UpdateRateChange = True
+            ' Returns False when no row exists for StDate or when either save returns False.
+            UpdateRateChange = iRes
         Catch ex As Exception
             Throw LANVOVEXError(ex, "UpdateRateChange", g_modName)
         Finally
@@ -544,9 +543,8 @@ Public Class bITaxPattern
                     PassReject = True
                 End If
             End If
-            ' PassReject returns True whenever no exception is thrown, including when no record
-            ' matches intITAXNo and vStartDate.
-            PassReject = True
+            ' PassReject returns False when no record matches intITAXNo and vStartDate or the
+            ' save returns False.
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassReject", g_modName)
         End Try
