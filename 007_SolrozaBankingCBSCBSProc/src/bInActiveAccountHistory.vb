@@ -324,6 +324,10 @@ Public Class bInActiveAccountHistory
                         ' here first.
                         Supervisor = iSpr
                         lblnReturn = GenerateInActiveChargesEntries()
+                        If lblnReturn = False Then
+                            PassReject = False
+                            Exit Function
+                        End If
                     ElseIf Status = AuthStatusEnum.HoldForReversal Then
                         'Insert account status
                         rsAcc = objldacref.GetRecord(CLng(Acno), "")
@@ -363,8 +367,8 @@ Public Class bInActiveAccountHistory
                 End If
                 ' Reloads the properties from the edited row so they match what is saved.
                 FillProperties()
-                ' The result is that of this save alone. A False from charge posting or from the
-                ' account update above is replaced.
+                ' The result is that of this save alone. A False from the account update above is
+                ' replaced.
                 lblnReturn = objiCBS.InsertUpdateRecord(rsMain)
             End If
             PassReject = lblnReturn
@@ -435,6 +439,7 @@ Public Class bInActiveAccountHistory
                     .Supervisor = Supervisor
                     .ServiceTaxVoucherInfo = ServiceTaxVoucherInfo
                     GenerateInActiveChargesEntries = .InsertUpdateRecord(EnumClass.DataUpdateEnum.InsertUpdate_SucessiveTransaction)
+                    If GenerateInActiveChargesEntries = False Then Exit Function
                     .AcNo = lngAcNo
                     .CrDr = TransactionNatureEnum.Credit
                     ' This must come before TrnAuto is reset, because it quotes the debit leg's
