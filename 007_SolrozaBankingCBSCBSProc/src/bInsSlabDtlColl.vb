@@ -29,6 +29,8 @@ Public Class bInsSlabDtlColl
                     If i = 1 Then
                         Index = ObjDInsuranceSlab.GetNextSerialNo(mcolInsuranceSlabDtl.Item(i).Acno, mcolInsuranceSlabDtl.Item(i).LimitNumber, mcolInsuranceSlabDtl.Item(i).SecurityCode, mcolInsuranceSlabDtl.Item(i).SecuritySrNo)
                         ObjDInsuranceSlab = Nothing
+                    Else
+                        Index = Index + 1
                     End If
                     ObjInsuranceSlab.SerialNo = Index
                 ElseIf UpdateMode = DataUpdateEnum.Update Then
