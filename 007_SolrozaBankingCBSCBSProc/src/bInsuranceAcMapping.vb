@@ -143,6 +143,7 @@ Public Class bInsuranceAcMapping : Inherits BusinessCommon
                 Call GetRecord(0)
             End If
             If UpdateMode = 1 Then
+                rsMain = rsMain.Clone()
                 Dim rsNewRow As DataRow
                 rsNewRow = rsMain.NewRow
                 rsMain.Rows.Add(rsNewRow)
