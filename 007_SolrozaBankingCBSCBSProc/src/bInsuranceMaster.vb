@@ -650,18 +650,17 @@ Public Class bInsuranceMaster
             ' its first row.
             If UpdateMode = 1 Then
                 If IsNothing(blnCstSecurityLine) Then
-                    GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , IsforDeposit)
+                    rsMain = MyData.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , , IsforDeposit)
                 Else
 
-                    GetRecord(CustNo, 0, 0, IsDummy, blnCstSecurityLine, , IsforDeposit)
+                    rsMain = MyData.GetRecord(CustNo, 0, 0, IsDummy, blnCstSecurityLine, False, , IsforDeposit)
                 End If
 
                 ' The lookup above gives rsMain the table's columns, so NewRow has the right
-                ' schema. FillRs always writes Rows(0), so the added row is the one filled only
-                ' when the lookup returned no rows. When rows are found, FillProperties also runs
-                ' and refills the properties from the first of them.
+                ' schema. The new row is put first, because FillRs always writes Rows(0), and the
+                ' properties are left as the caller set them.
                 dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             Else
                 If IsNothing(blnCstSecurityLine) Then
                     ' If this lookup returns no rows, FillRs fails at Rows(0) and the error is
