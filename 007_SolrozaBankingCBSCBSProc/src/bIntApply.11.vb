@@ -28,7 +28,7 @@ Partial Public Class bIntApply
             myBankNature = getBankNature
             objDInt = New Solroza.Banking.CBS.CBSData.dIntCalc
 
-            Dim pLastWorkingDate As Date
+            Dim pLastWorkingDate As Date = pLastWorkDate
             If blnCallFromDayBeginForLoanInt = False Then
                 mytds = objDInt.gDataSetForIntApplication(pLastWorkingDate, Me.txtFromAcNo, Me.txtToAcNo, Me.txtFromBr, Me.txtToBr, pFromAcType, pToAcType, pCurrencyCode, 0)
             Else
@@ -176,7 +176,7 @@ NextRow:
 
 
                 rsAcMst = objDInt.GetRecordSet(vSql)
-                If rsAcMst Is Nothing Or rsAcMst.Rows.Count <= 0 Then
+                If rsAcMst Is Nothing OrElse rsAcMst.Rows.Count <= 0 Then
                     GoTo NextRow
                 End If
 
@@ -213,9 +213,10 @@ NextRow:
 
                 fAccumApplicationInPartyEVBEFEN()
 
-                ' vAccumulateTillTdBatchNo is declared before the loop, so when objDailyTrans
-                ' is Nothing it keeps the batch number of an earlier row.
+                ' vAccumulateTillTdBatchNo is declared before the loop, so it is cleared here
+                ' and stays 0 when objDailyTrans is Nothing for this row.
                 If IntAppFrom > 0 Then
+                    vAccumulateTillTdBatchNo = 0
                     If Not objDailyTrans Is Nothing Then
                         vAccumulateTillTdBatchNo = objDailyTrans.TDBatchNumber
                     End If
