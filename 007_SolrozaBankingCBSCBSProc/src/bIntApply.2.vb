@@ -58,11 +58,13 @@ Partial Public Class bIntApply
                 Dim dblOldDebit As Decimal = 0
                 vnBrNormalAgCl = 0
                 drAcType = Nothing
-                ' Only the first account type matching code and currency is used. drAcType
-                ' stays Nothing if none matches.
+                ' Only the first account type matching code and currency is used. The pair
+                ' is skipped if none matches.
                 arrDr = rsAcType.Select("code = " & dr("code") & " and currencycode = '" & dr("currencycode") & "'")
                 If arrDr.Length > 0 Then
                     drAcType = arrDr(0)
+                Else
+                    Continue For
                 End If
                 mVarCurrencyCode = dr("currencycode")
 
@@ -308,7 +310,7 @@ Partial Public Class bIntApply
                     End If
 
                     ' Once the detail row is written, pending debit is folded in. Indicator 1
-                    ' goes into accumulated interest (silent interest for EVBEFEN) as an absolute
+                    ' goes into accumulated interest (silent interest for EVBEFEN base type 5) as an absolute
                     ' value, and indicator 2 goes into Ind7. For example, AccuInt 100 + DrInt
                     ' 40 + PnlInt 10 gives 150. The pending fields are then zeroed so the
                     ' account master stores nothing outstanding.
@@ -316,7 +318,7 @@ Partial Public Class bIntApply
                         DrIntApplDt = ApplyDate
                         If Not IsDBNull(drAcMst("InterestIndDr")) Then
                             If drAcMst("InterestIndDr") = 1 Then
-                                If bankNature = BankNatureEnum.EVBEFEN Then
+                                If bankNature = BankNatureEnum.EVBEFEN AndAlso drAcMst("BaseType") = 5 Then
                                     SilentInterest = SilentInterest + DrInt + PnlInt
                                     SilentInterest = Math.Abs(SilentInterest)
                                 Else
@@ -433,6 +435,7 @@ Partial Public Class bIntApply
 ContinueLoan:
                 '-------------------------Update the ApplyStatus to True after Interest is applied and if no rows in ACMST
                 If IntAppFrom > 0 Then
+                    BatchNumber = 0
                     If Not objDailyTrans Is Nothing Then
                         BatchNumber = objDailyTrans.TDBatchNumber
                     End If
