@@ -24,6 +24,7 @@ Partial Public Class bIntApply
                 rsAcTypeBr = setToPass.Tables("AccountTypeBrParam")
                 rsAcType = setToPass.Tables("AccountType")
             End If
+            Return True
 
         Catch excp As Exception
             Throw LANVOVEXError(excp, cFunName, g_modName)
@@ -77,6 +78,7 @@ Partial Public Class bIntApply
                         ' these accounts.
                         drAcMst("PenalInterest") = 0
                         If curActInt <> 0 Then
+                            drAcMst("DrInterest") = curActInt
                             ' Worked example of the cap: limit 1000, over-limit 900, interest 300.
                             ' 900 + 300 exceeds 1000, so the pending amount starts at 300. The
                             ' difference is 1000 - 900 - 300 = -200. The headroom 1000 - 900 = 100
@@ -305,7 +307,7 @@ Partial Public Class bIntApply
             rsTemp.RowFilter = " isnull(InterestIndDr,0) = 0 and isnull(AgClgInterest,0) > 0 "
 
             For i = 0 To rsTemp.Count - 1
-                If (((rsTemp(i)("InterestIndDr") = 0) Or (IsDBNull(rsTemp(i)("InterestIndDr")))) And (rsTemp(i)("AgClgInterest") > 0)) Then
+                If (((IsDBNull(rsTemp(i)("InterestIndDr"))) OrElse (rsTemp(i)("InterestIndDr") = 0)) And (rsTemp(i)("AgClgInterest") > 0)) Then
                     vnDTAmount = rsTemp(i)("AgClgInterest")
                     roundOffVal = CDec(IIf(IsDBNull(dr("DebitInterestRoundOff")), 0, dr("DebitInterestRoundOff")))
                     ' This uses Math.Round, not RoundOff, with the setting as a digit count, and
