@@ -259,7 +259,7 @@ Partial Public Class bIntApply
 
             RDView = rsAcMst.DefaultView
             ' Posting needs FLDSIQInterest > 0 and InterestIndFLDSIQ = 0.
-            RDView.RowFilter = " isnull(InterestIndFLDSIQ,0) = 0  and isnull(FLDSIQInterest,0) = 0 "
+            RDView.RowFilter = " isnull(InterestIndFLDSIQ,0) = 0  and isnull(FLDSIQInterest,0) > 0 "
 
             For i = 0 To RDView.Count - 1
                 vnIntIndFLDSIQ = IIf(IsDBNull(RDView(i)("InterestIndFLDSIQ")), 0, RDView(i)("InterestIndFLDSIQ"))
