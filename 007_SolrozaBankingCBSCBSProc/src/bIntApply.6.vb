@@ -246,10 +246,10 @@ Partial Public Class bIntApply
                     End If
                 End If
 
-                ' vsDTParticular is not set again here, so the penal entries carry the last text
-                ' from the Ind7 block. That is the reversal text if the reversal ran, or the
-                ' application text otherwise.
+                ' vsDTParticular is set again here, so the penal credit entry carries its own
+                ' penal description.
                 vnDTAmount = vnBrInd7Penal
+                vsDTParticular = "Application for Ind7 Penal Int A/c"
                 If blnDoesSweep And vnDTAmount <> 0 Then
                     If varPenalIntCrAcNo > 0 Then
                         vnDTAcNo = varPenalIntCrAcNo
