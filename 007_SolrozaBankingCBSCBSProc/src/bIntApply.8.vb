@@ -36,8 +36,8 @@ Partial Public Class bIntApply
             strSelectQuery = dbHelper.GetSelectQuery("FwdIntProvision") & " where 1 =2 "
             rsFwdIntProv = objdIntCalc.GetRecordSet(strSelectQuery)
 
-            strSelectQuery = strSelectQuery & " Select Sum (d.DebitInt), Sum(d.CreditInt), " & _
-                             "Sum(d.PenalInt), Sum(d.AgClgInt), " & _
+            strSelectQuery = " Select Sum (d.DebitInt) as DrInterest, Sum(d.CreditInt) as CrInterest, " & _
+                             "Sum(d.PenalInt) as PenalInterest, Sum(d.AgClgInt) as AgClgInterest, " & _
                             "a.BranchCode , a.AcType , a.DrInterestApplDate " & _
                             "  from accountmaster a, accounts b, accounttypeBranchParameters c, " & _
                             "LastIntProduct d where  a.acno = b.acno and " & _
@@ -46,7 +46,7 @@ Partial Public Class bIntApply
                             "a.DrInterestInd = 0 and " & _
                             "(b.actype = c.actype and b.branchcode = c.branchcode " & _
                             "and c.productcode <> 1) and " & _
-                            "d.Date > " & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & _
+                            "d.Date > '" & cDataCommon.GetDateStringForSQL(CDate(ApplyDate), False) & _
                             "' and b.Acno = d.Acno group by a.BranchCode , " & _
                             "a.AcType, a.DrInterestApplDate "
 
@@ -55,7 +55,7 @@ Partial Public Class bIntApply
             With rsLastIntProd
                 For Each rs As DataRow In rsLastIntProd.Rows
 
-                    strSelectQuery = dbHelper.GetSelectQuery("accountType") & " where code = " & rs("code")
+                    strSelectQuery = dbHelper.GetSelectQuery("accountType") & " where code = " & rs("AcType")
                     rsAcType = objdIntCalc.GetRecordSet(strSelectQuery)
 
                     ' Each component is taken as an absolute value, so the stored sign does not
@@ -64,15 +64,15 @@ Partial Public Class bIntApply
                     dblNetProvision = CDbl(Abs(rs("CrInterest")) - Abs(rs("DrInterest")) - Abs(rs("AgClgInterest")) - Abs(rs("PenalInterest")))
 
                     With rsAcType
-                        dbFwdIntReceivableAC = CDbl(rs("InterestReceivedAccount"))
-                        dbFwdIntPayableAC = CDbl(rs("InterestPaidAccount"))
-                        dblAgClgIntAC = CDbl(rs("AgainstClgInterestAccount"))
-                        dblPosnlIntAC = CDbl(rs("PenalInterestAccount"))
-                        dblTDSAC = CDbl(rs("TDSPayableGLAccount"))
+                        dbFwdIntReceivableAC = CDbl(.Rows(0)("InterestReceivedAccount"))
+                        dbFwdIntPayableAC = CDbl(.Rows(0)("InterestPaidAccount"))
+                        dblAgClgIntAC = CDbl(.Rows(0)("AgainstClgInterestAccount"))
+                        dblPosnlIntAC = CDbl(.Rows(0)("PenalInterestAccount"))
+                        dblTDSAC = CDbl(.Rows(0)("TDSPayableGLAccount"))
 
                         'Changes as on 21/04/2004
-                        dbIntPaidAC = CDbl(rs("InterestPayableAccount"))
-                        dbIntRecAC = CDbl(rs("InterestreceivableAccount"))
+                        dbIntPaidAC = CDbl(.Rows(0)("InterestPayableAccount"))
+                        dbIntRecAC = CDbl(.Rows(0)("InterestreceivableAccount"))
                         'End --- Changes as on 21/04/2004
                     End With
 
@@ -137,7 +137,7 @@ Partial Public Class bIntApply
                                     rsRow("IntNature") = TransactionNatureEnum.Credit
 
                                 Else
-                                    rsRow("AcNo") = dblFwdIntAcnotoBePosted
+                                    rsRow("AcNo") = dbIntRecAC
                                     rsRow("IntNature") = TransactionNatureEnum.Penal
                                 End If
                                 rsRow("IntApplyDate") = Format(ApplyDate, "DD/MMM/YYYY")
