@@ -173,7 +173,7 @@ Public Class bIntCalc
             ChkDebit = mvarChkDr
         End Get
         Set(ByVal Value As Byte)
-            mvarChkDr = ChkDebit
+            mvarChkDr = Value
         End Set
     End Property
 
@@ -1145,7 +1145,7 @@ Public Class bIntCalc
         Dim objDataLayer As dIntCalc
         Try
             objDataLayer = New dIntCalc
-            mdr = objDataLayer.GetRecordSet(dbHelper.GetSelectQuery("intapplieddetails") & " where acno = " & pAcNo & " and " & objDataLayer.GetIsNullForSQL & "(amountrec,0) < (Drinterest + penalinterest + ind7interest) and intapplydate <='" & objDataLayer.GetDateStringForSQL(CDate(mworkingdate)) & "'")
+            mdr = objDataLayer.GetRecordSet(dbHelper.GetSelectQuery("intapplieddetails") & " where acno = " & pAcNo & " and " & objDataLayer.GetIsNullForSQL & "(amountrec,0) < (" & objDataLayer.GetIsNullForSQL & "(Drinterest,0) + " & objDataLayer.GetIsNullForSQL & "(penalinterest,0) + " & objDataLayer.GetIsNullForSQL & "(ind7interest,0)) and intapplydate <='" & objDataLayer.GetDateStringForSQL(CDate(mworkingdate)) & "'")
             With mdr
                 If .Rows.Count = 0 Then
                     Exit Sub
@@ -1219,6 +1219,7 @@ Public Class bIntCalc
             End If
             mAmount = pAmount
             If mAmount = 0 Then Exit Function
+            If Not bAc.GetRecord(mLateIntAcNo) Then Exit Function
             With objDailyTran
                 .InitTrn()
                 .AcNo = pAcno
@@ -1319,7 +1320,7 @@ Public Class bIntCalc
                 objDataLayer.ExecCmd("Delete LateIntLog where " & objDataLayer.GetIsNullForSQL & "(Status,0) = 0 and AcNo = " & pAcno & " and  branchcode = " & mBranchCode)
 
                 With DtTextLateInt
-                    For i As Integer = 1 To DtTextLateInt.Rows.Count - 1
+                    For i As Integer = 0 To DtTextLateInt.Rows.Count - 1
                         mPrIntDue = 0 : mPrDue = 0 : mDays = 0 : mLateIntOnPrAmt = 0 : mLateIntOnIntAmt = 0
                         ' Days run from the instalment date to the day before the working date. An
                         ' instalment due on the 1st with working date the 31st gives 29 days.
@@ -1385,8 +1386,8 @@ Public Class bIntCalc
                         mLateInt = Fix(mLateInt) + (RoundInt / 100.0)
                     Else
                         RoundInt = mLateInt + RoundV
-                        RoundInt = Int(RoundInt * RoundValue)
-                        RoundInt = Int(((RoundInt / RoundValue) * 100) + 0.1)
+                        RoundInt = Int(RoundInt / CDbl(AcType.LateIntRoundOff))
+                        RoundInt = Int(((RoundInt * CDbl(AcType.LateIntRoundOff)) * 100) + 0.1)
                         mLateInt = RoundInt / 100.0
                     End If
                 End If

@@ -32,6 +32,9 @@ Public Class InterestJobTests
         Dim run As New bIntCalc With {.OptPrint = 0, .frmoptAddReplace = 1, .txtStartDate = #10/1/2026#, .txtEndDate = QuarterEnd}
         Assert.False(run.IsValid(0))
         Assert.Equal(run.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0932"), run.ErrorStr)
+        ' Debit interest ticked alone is enough.
+        Dim drRun As New bIntCalc With {.OptPrint = 0, .frmoptAddReplace = 1, .ChkDebit = 1, .txtStartDate = #10/1/2026#, .txtEndDate = QuarterEnd}
+        Assert.True(drRun.IsValid(0), drRun.ErrorStr)
 
         For Each a In {New With {.Balance = 10000D, .Interest = 19.73D, .Applied = 20D}, New With {.Balance = 25000D, .Interest = 49.32D, .Applied = 49D}}
             Dim sb As Double = LoanJobTests.OpenAccount("ANIL DESAI", 10, 0)
