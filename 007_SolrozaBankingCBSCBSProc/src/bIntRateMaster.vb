@@ -748,31 +748,31 @@ Public Class bIntRateMaster
                                 End If
                             End If
                             If IIf(IsDBNull(.Amount6), 0, .Amount6) <> Amount6 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount6", Amount6, "Old Amount6: " & Amount6, .Amount6, "New Amount6: " & .Amount6, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount6", .Amount6, "Old Amount6: " & .Amount6, Amount6, "New Amount6: " & Amount6, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Rate6), 0, .Rate6) <> Rate6 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate6", Rate6, "Old Rate6 : " & Rate6, .Rate6, "New Rate6 : " & .Rate6, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate6", .Rate6, "Old Rate6 : " & .Rate6, Rate6, "New Rate6 : " & Rate6, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Amount7), 0, .Amount7) <> Amount7 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount7", Amount7, "Old Amount7: " & Amount7, .Amount7, "New Amount7: " & .Amount7, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount7", .Amount7, "Old Amount7: " & .Amount7, Amount7, "New Amount7: " & Amount7, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Rate7), 0, .Rate7) <> Rate7 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate7", Rate7, "Old Rate7 : " & Rate7, .Rate7, "New Rate7 : " & .Rate7, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate7", .Rate7, "Old Rate7 : " & .Rate7, Rate7, "New Rate7 : " & Rate7, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Amount8), 0, .Amount8) <> Amount8 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount8", Amount8, "Old Amount8: " & Amount8, .Amount8, "New Amount8: " & .Amount8, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount8", .Amount8, "Old Amount8: " & .Amount8, Amount8, "New Amount8: " & Amount8, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Rate8), 0, .Rate8) <> Rate8 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate8", Rate8, "Old Rate8 : " & Rate8, .Rate8, "New Rate8 : " & .Rate8, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate8", .Rate8, "Old Rate8 : " & .Rate8, Rate8, "New Rate8 : " & Rate8, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Amount9), 0, .Amount9) <> Amount9 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount9", Amount9, "Old Amount9: " & Amount9, .Amount9, "New Amount9: " & .Amount9, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount9", .Amount9, "Old Amount9: " & .Amount9, Amount9, "New Amount9: " & Amount9, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Rate9), 0, .Rate9) <> Rate9 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate9", Rate9, "Old Rate9 : " & Rate9, .Rate9, "New Rate9 : " & .Rate9, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate9", .Rate9, "Old Rate9 : " & .Rate9, Rate9, "New Rate9 : " & Rate9, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Amount10), 0, .Amount10) <> Amount10 Then
-                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount10", Amount10, "Old Amount10: " & Amount10, .Amount10, "New Amount10: " & .Amount10, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
+                                objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Amount10", .Amount10, "Old Amount10: " & .Amount10, Amount10, "New Amount10: " & Amount10, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
                             End If
                             If IIf(IsDBNull(.Rate10), 0, .Rate10) <> Rate10 Then
                                 objHist.AddChanges(BranchCode, pBatchID, "IntRateMaster", "Rate10", .Rate10, "Old Rate10 : " & .Rate10, Rate10, "New Rate10 : " & Rate10, Acno, 0, ddate, lngUserID, 0, 0, 0, DBNull.Value, Auto_Renamed, RateType, intModCode)
