@@ -121,7 +121,8 @@ Public Class bIntRateMasterDefault
             ' interest-rate type, to get the target columns. Without it NewRow would fail on
             ' Nothing.
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
-                GetRecord(0, InterestRateTypeEnum.InterestRate)
+                rsMain = obj.GetRecord(0, InterestRateTypeEnum.InterestRate)
+                rsMain.Rows.Clear()
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
 
