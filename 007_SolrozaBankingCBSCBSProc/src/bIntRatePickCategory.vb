@@ -116,8 +116,8 @@ Public Class bIntRatePickCategory
             Sex = IIf(IsDBNull(rsMain.Rows(0)("Sex")), "", rsMain.Rows(0)("Sex"))
             FKCode = IIf(IsDBNull(rsMain.Rows(0)("FKCode")), "", rsMain.Rows(0)("FKCode"))
             PKCategory = IIf(IsDBNull(rsMain.Rows(0)("PKCategory")), "", rsMain.Rows(0)("PKCategory"))
-            EffectiveFrom = IIf(IsDBNull(rsMain.Rows(0)("EffectiveFrom")), System.DBNull.Value, rsMain.Rows(0)("EffectiveFrom"))
-            EffectiveTo = IIf(IsDBNull(rsMain.Rows(0)("EffectiveTo")), System.DBNull.Value, rsMain.Rows(0)("EffectiveTo"))
+            EffectiveFrom = IIf(IsDBNull(rsMain.Rows(0)("EffFromDate")), System.DBNull.Value, rsMain.Rows(0)("EffFromDate"))
+            EffectiveTo = IIf(IsDBNull(rsMain.Rows(0)("EffToDate")), System.DBNull.Value, rsMain.Rows(0)("EffToDate"))
         Catch ex As Exception
             Throw LANVOVEXError(ex, cProcName, g_modName)
         End Try
@@ -163,7 +163,7 @@ Public Class bIntRatePickCategory
         End Try
     End Function
     ''' <summary>
-    ''' Insert reloads the table by PKCategory and appends a fresh row. Any other mode writes over
+    ''' Insert reloads the table by PKCategory and adds a fresh row at position 0. Any other mode writes over
     ''' row 0 of the table from the last GetRecord, so an update needs a prior GetRecord that found
     ''' a row, or FillRs fails.
     ''' </summary>
@@ -176,9 +176,9 @@ Public Class bIntRatePickCategory
             If UpdateMode = DataUpdateEnum.Insert Then
                 ' This table is replaced by the one GetRecord returns on the next line.
                 rsMain = New DataTable
-                GetRecord(PKCategory)
+                rsMain = obj.GetRecord(PKCategory)
                 dr = rsMain.NewRow()
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
 
                 'add record
             End If
