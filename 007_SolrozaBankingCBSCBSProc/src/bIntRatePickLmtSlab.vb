@@ -129,10 +129,12 @@ Public Class bIntRatePickLmtSlab
         Try
             obj = New dIntRatePickLmtSlab
 
-            ' A table is loaded and a row added only when nothing has been loaded yet. After an
-            ' earlier GetRecord, row 0 of that table is overwritten whatever UpdateMode holds.
+            ' A table is loaded when nothing has been loaded yet, and a row is added when it holds
+            ' none. Row 0 of that table is overwritten whatever UpdateMode holds.
             If rsMain Is Nothing Then
-                GetRecord(PKLmtSlab)
+                rsMain = obj.GetRecord(PKLmtSlab)
+            End If
+            If rsMain.Rows.Count = 0 Then
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
