@@ -89,7 +89,7 @@ Public Class bIntRatePickMaster : Inherits BusinessCommon
             objData = New CBSData.dIntRatePickMaster
             ' With nothing loaded yet, GetRecord(-1) is used only for the table it leaves in
             ' rsMain. The new row has to be added before FillRs, which writes into Rows(0).
-            If rsMain Is Nothing Then
+            If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then
                 GetRecord(-1)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
