@@ -157,14 +157,15 @@ Public Class bIntRatePickSlab : Inherits BusinessCommon
         Dim objData As CBSData.dIntRatePickSlab
         Try
             objData = New CBSData.dIntRatePickSlab
-            ' GetRecord also calls FillProperties when PKSlab already exists. That replaces
-            ' any properties set before this call with the stored values before FillRs writes
-            ' them back. FillRs writes into Rows(0), so the added row receives them only when
-            ' the lookup returned no rows.
+            ' The table is read directly from the data layer, so properties set before this
+            ' call are kept. A new row is added only when the lookup returned no rows, and
+            ' FillRs then writes the properties into Rows(0).
             If rsMain Is Nothing Then
-                GetRecord(PKSlab)
-                dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain = objData.GetRecord(PKSlab)
+                If rsMain.Rows.Count = 0 Then
+                    dr = rsMain.NewRow
+                    rsMain.Rows.Add(dr)
+                End If
             End If
             FillRs()
             blnSucceed = objData.InsertUpdateRecord(rsMain)
