@@ -266,7 +266,7 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
                     tmpRes = .InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsCat)
                 End With
             End If
-            pobjIntRtPkCat = Nothing
+            pobjIntRtPkCat = New bIntRatePickCategory
             If tmpRes = True Then
                 With pobjIntRtPkCat
                     tmpRes = pobjIntRtPkSlab.InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsSlab)
