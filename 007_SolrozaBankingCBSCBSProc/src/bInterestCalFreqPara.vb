@@ -118,7 +118,7 @@ Public Class bInterestCalFreqPara
             rdi = New Solroza.Banking.CBS.CBSData.dInterestCalFreqPara
             ' Me.AcType is a String and is passed to a Long parameter, so it must hold a number
             ' here.
-            GetRecord(Me.AcType, CurrencyCode)
+            rsMain = rdi.GetRecord(Me.AcType, CurrencyCode)
             ' An existing row is edited in place. Otherwise a new row is appended, so FillRs
             ' always finds Rows(0).
             If rsMain.Rows.Count <> 0 Then
