@@ -132,12 +132,12 @@ Partial Public Class bIntroducer
     End Sub
 
     ''' <summary>
-    ''' Writes the properties back into the first row of rsMain, the reverse of FillProperties: zero
-    ''' numbers and an empty Name are stored as null.
+    ''' Writes the properties back into dr (the new row when adding, else the first row of rsMain),
+    ''' the reverse of FillProperties: zero numbers and an empty Name are stored as null.
     ''' </summary>
     Private Sub FillRs()
         Try
-            dr = rsMain.Rows(0)
+            If dr Is Nothing Then dr = rsMain.Rows(0)
             dr.Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
             dr.Item("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
             dr.Item("Name") = IIf(Name = "", DBNull.Value, Name)
@@ -200,13 +200,14 @@ Partial Public Class bIntroducer
             ' With no table loaded, or in Add mode, the account's table is fetched first so the
             ' new row gets its columns. Or evaluates both sides.
             If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
-                GetRecord(Acno)
+                rsMain = dbIntroducer.GetRecord(Acno, Nothing)
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
                 ' A new record is stamped with the branch's working date. An edit stamps only
                 ' ModifiedOn and keeps CreatedOn as loaded.
                 CreatedOn = FetchWorkingDate(BranchCode)
             Else
+                dr = rsMain.Rows(0)
                 ModifiedOn = FetchWorkingDate(BranchCode)
             End If
 
