@@ -100,10 +100,10 @@ Public Class bInwClgSignVerify
             Dim dr As DataRow = rsMain.Rows(0)
             Try
                 BranchCode = IIf(IsDBNull(dr("BranchCode")), 0, dr("BranchCode"))
-                TrnDate = GetDateForDB("TrnDate")
+                TrnDate = GetDateForDB(dr("TrnDate"))
                 Auto = IIf(IsDBNull(dr("Auto")), 0, dr("Auto"))
                 Opr = IIf(IsDBNull(dr("Opr")), 0, dr("Opr"))
-                VerifyTime = GetDateForDB("VerifyTime")
+                VerifyTime = GetDateForDB(dr("VerifyTime"))
                 verifyNode = IIf(IsDBNull(dr("verifyNode")), 0, dr("verifyNode"))
                 ClientIP = IIf(IsDBNull(dr("ClientIP")), "", dr("ClientIP"))
                 VerifyStatus = IIf(IsDBNull(dr("VerifyStatus")), 0, dr("VerifyStatus"))
