@@ -227,14 +227,17 @@ Public Class bKPIEntry
 			lvarCBSData = New dKPIEntry
 			
 			' With no row loaded yet, the stored row is fetched by the current KPIMstCode and
-			' KPIFactor. If one exists, its values replace the properties.
+			' KPIFactor. The properties keep the values the caller set; only a Code left at 0
+			' is taken from the stored row, so an update saves the row under its own key.
 			If rsMain Is Nothing Then
 				rsMain = New DataTable
-				GetRecord(KPIMstCode, KPIFactor)
+				rsMain = lvarCBSData.GetRecord(KPIMstCode, KPIFactor)
+				If Code = 0 AndAlso rsMain.Rows.Count > 0 Then Code = GetLongValue(rsMain.Rows(0)("Code"))
 			End If
 			
 			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
 				Dim newRow As DataRow = rsMain.NewRow
+				rsMain.Rows.Clear()
 				rsMain.Rows.Add(newRow)
 			End If
 			
