@@ -872,6 +872,8 @@ Public Class bKYCDetails
                                 ' 9 instead of restoring a value.
                                 If UCase(Trim(rshistRow("OldValue") & "")) = "NEW RECORD" Then
                                     rsMain.Rows(0).Item("Status") = 9
+                                ElseIf (rshistRow("OldValue") & "") = "" Then
+                                    rsMain.Rows(0).Item(intOrgCode) = DBNull.Value
                                 Else
                                     rsMain.Rows(0).Item(intOrgCode) = rshistRow("OldValue")
                                 End If
