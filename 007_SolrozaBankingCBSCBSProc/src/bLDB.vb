@@ -208,27 +208,27 @@ Public Class bLDB
                     ' A code is compared as text, so a DBNull column ("") against a code of 0
                     ' ("0") counts as a change and is logged.
                     If rsMainRow.Item("DistCode").ToString.Trim.ToUpper <> (DistCode & "").Trim.ToUpper Then
-                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "DistCode", rsMainRow.Item("DistCode").ToString, "Old DistCode: " & rsMainRow.Item("DistCode").ToString, Descr, "New DistCode: " & DistCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
+                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "DistCode", rsMainRow.Item("DistCode").ToString, "Old DistCode: " & rsMainRow.Item("DistCode").ToString, CStr(DistCode), "New DistCode: " & DistCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
                     End If
                     rsMainRow.Item("DistCode") = DistCode
                 Case BankNatureLDB.Tahsil
                     If rsMainRow.Item("TahsilCode").ToString.Trim.ToUpper <> (TahsilCode & "").Trim.ToUpper Then
-                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "TahsilCode", rsMainRow.Item("TahsilCode").ToString, "Old TahsilCode: " & rsMainRow.Item("TahsilCode").ToString, Descr, "New TahsilCode: " & TahsilCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
+                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "TahsilCode", rsMainRow.Item("TahsilCode").ToString, "Old TahsilCode: " & rsMainRow.Item("TahsilCode").ToString, CStr(TahsilCode), "New TahsilCode: " & TahsilCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
                     End If
                     rsMainRow.Item("TahsilCode") = TahsilCode
                 Case BankNatureLDB.Thana
                     If rsMainRow.Item("ThanaCode").ToString.Trim.ToUpper <> (ThanaCode & "").Trim.ToUpper Then
-                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "ThanaCode", rsMainRow.Item("ThanaCode").ToString, "Old ThanaCode: " & rsMainRow.Item("ThanaCode").ToString, Descr, "New ThanaCode: " & ThanaCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
+                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "ThanaCode", rsMainRow.Item("ThanaCode").ToString, "Old ThanaCode: " & rsMainRow.Item("ThanaCode").ToString, CStr(ThanaCode), "New ThanaCode: " & ThanaCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
                     End If
                     rsMainRow.Item("ThanaCode") = ThanaCode
                 Case BankNatureLDB.Block
                     If rsMainRow.Item("BlockCode").ToString.Trim.ToUpper <> (BlockCode & "").Trim.ToUpper Then
-                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "BlockCode", rsMainRow.Item("BlockCode").ToString, "Old BlockCode: " & rsMainRow.Item("BlockCode").ToString, Descr, "New BlockCode: " & BlockCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
+                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "BlockCode", rsMainRow.Item("BlockCode").ToString, "Old BlockCode: " & rsMainRow.Item("BlockCode").ToString, CStr(BlockCode), "New BlockCode: " & BlockCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
                     End If
                     rsMainRow.Item("BlockCode") = BlockCode
                 Case BankNatureLDB.Gram
                     If rsMainRow.Item("GramCode").ToString.Trim.ToUpper <> (GramCode & "").Trim.ToUpper Then
-                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "GramCode", rsMainRow.Item("GramCode").ToString, "Old GramCode: " & rsMainRow.Item("GramCode").ToString, Descr, "New GramCode: " & GramCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
+                        objChangeHistory.AddChanges(9999, CType(mNOi, Int32), rsMainRow.Table.TableName, "GramCode", rsMainRow.Item("GramCode").ToString, "Old GramCode: " & rsMainRow.Item("GramCode").ToString, CStr(GramCode), "New GramCode: " & GramCode, 0, CType(0, Int16), mTime, Operator_Renamed, Operator_Renamed, 1, CType(NodeId, Int16), DBNull.Value, CType(pKeyFld, Double), CType(pKeyValue, Double), 0, Nothing)
                     End If
                     rsMainRow.Item("GramCode") = GramCode
             End Select
