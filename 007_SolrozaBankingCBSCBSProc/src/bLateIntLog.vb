@@ -173,8 +173,8 @@ Public Class bLateIntLog
         End With
     End Sub
     ''' <summary>
-    ''' strsql is passed to the data layer with mAuto. Exceptions are caught and dropped, so a
-    ''' failed read returns False just like a missing row.
+    ''' strsql is passed to the data layer with mAuto. A failed read raises the error to the
+    ''' caller; a missing row returns False.
     ''' </summary>
     Public Function GetRecord(ByVal mAuto As Integer, Optional ByVal strsql As String = "") As Boolean
         Dim mvarBusObj As dLateIntLog
@@ -189,6 +189,7 @@ Public Class bLateIntLog
             End If
 
         Catch exp As Exception
+            Throw LANVOVEXError(exp, "GetRecord", g_modName)
         Finally
             mvarBusObj = Nothing
         End Try
