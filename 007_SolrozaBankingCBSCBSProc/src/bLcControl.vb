@@ -448,6 +448,14 @@ Partial Public Class bLcControl
                     vCH.AddChanges(9999, vHistoryRefNo, "LCControl", "ChargesPLAcName", vOldChargesPLAcName, mvarCurrency & " Old ChargesPLAcName: " & vOldChargesPLAcName, ChargesPLAcName, mvarCurrency & " New ChargesPLAcName: " & ChargesPLAcName, 0D, 0, vNowDate, CInt(mvarOperator), 0, 0, 0, System.DBNull.Value, vNumCode, 0D, Val(CStr(vEvent)), Nothing)
                 End If
                 vOldChargesPLAcName = IIf(IsDBNull(.Rows(0).Item("ChargesPLAcName")), "", .Rows(0).Item("ChargesPLAcName"))
+                If vOldStatus <> Status Then
+                    vChanged = True
+                    vCH.AddChanges(9999, vHistoryRefNo, "LCControl", "Status", CStr(vOldStatus), mvarCurrency & " Old Status: " & vOldStatus, CStr(Status), mvarCurrency & " New Status: " & Status, 0D, 0, vNowDate, CInt(mvarOperator), 0, 0, 0, System.DBNull.Value, vNumCode, 0D, Val(CStr(vEvent)), Nothing)
+                End If
+                If vOldDepAcType <> DepAcType Then
+                    vChanged = True
+                    vCH.AddChanges(9999, vHistoryRefNo, "LCControl", "DepAcType", CStr(vOldDepAcType), mvarCurrency & " Old DepAcType: " & vOldDepAcType, CStr(DepAcType), mvarCurrency & " New DepAcType: " & DepAcType, 0D, 0, vNowDate, CInt(mvarOperator), 0, 0, 0, System.DBNull.Value, vNumCode, 0D, Val(CStr(vEvent)), Nothing)
+                End If
             End With
 
         Catch ex As Exception
