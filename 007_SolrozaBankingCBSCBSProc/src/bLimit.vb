@@ -1221,7 +1221,7 @@ CalculationDone:
 
             ' The document renewal date is also checked against the limit's effective date, not
             ' only against the document effective date.
-            If Not IsDateNull(mvarDocRenewalDate) Then
+            If Not IsDateNull(mvarDocRenewalDate) And Not IsDateNull(mvarEffectiveDate) Then
                 If CDate(mvarDocRenewalDate) < CDate(mvarEffectiveDate) Then
                     isValidGeneral = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0980") & "|" '"Document renewal date shouldn't be less than the effective date|"
@@ -1258,8 +1258,7 @@ CalculationDone:
     ''' <summary>
     ''' Applies a supervisor's pass to a limit. The record is loaded first because the stock
     ''' schedule, the credit line update and the security step all use its loaded properties. The
-    ''' returned value is the result of the final limit save. Earlier step results are replaced by
-    ''' it, except where a failure exits early.
+    ''' returned value is False when any step, or the final limit save, fails.
     ''' </summary>
     Public Function Pass(ByRef AuthoId As AuthoIDEnum, ByVal iBranchId As Integer, ByVal dblAcNo As Double, _
                         ByVal iLmtNo As Short, ByVal iSpr As Integer) As Boolean
@@ -1277,6 +1276,7 @@ CalculationDone:
             iNodeId = Me.NodeID
             CustNo = gCustomerID(dblAcNo)
             If GetRecord(dblAcNo, iLmtNo) = True Then
+                Pass = True
                 If AuthoId = AuthoIDEnum.LimitAuthorisation Then
                     ' Stock statements are scheduled only for LimitAuthorisation and only when a
                     ' stock frequency is set. GenerateStockSchedule needs a frequency above zero,
@@ -1285,10 +1285,10 @@ CalculationDone:
                         Pass = GenerateStockSchedule()
                     End If
                 End If
-                Pass = UpdateCustomerCreditLine_PassRejEntry(AuthoId, TransactionPassRejectEnum.Pass)
+                Pass = UpdateCustomerCreditLine_PassRejEntry(AuthoId, TransactionPassRejectEnum.Pass) And Pass
                 If Me.AgainstSecurityLine = 1 Then
 
-                    Pass = UpdateCustomerSecurityLine(AuthoId, TransactionPassRejectEnum.Pass)
+                    Pass = UpdateCustomerSecurityLine(AuthoId, TransactionPassRejectEnum.Pass) And Pass
                 Else
                     If Me.AgainstSecurityLine = 0 Then
 
@@ -1314,7 +1314,7 @@ CalculationDone:
                 ' Authorised 0 with the supervisor recorded marks the limit as passed.
                 rsMain.Rows(0)("Authorised") = 0
                 rsMain.Rows(0)("Supervisor") = iSpr
-                Pass = oD.InsertUpdateRecord(rsMain)
+                Pass = oD.InsertUpdateRecord(rsMain) And Pass
 
                 If AuthoId = AuthoIDEnum.Correction_Pass Then
                     ' The caller must set BatchIdForPassReject before a correction pass.
@@ -1358,6 +1358,7 @@ CalculationDone:
             oDChangeHistory = New CBSData.dChangeHistory
             CustNo = gCustomerID(Acno)
             If Me.GetRecord(Acno, iLmtNo) = True Then
+                Reject = True
                 If AuthoId = AuthoIDEnum.LimitAuthorisation Then
                     rsMain.Rows(0)("Status") = 9
                 End If
@@ -1384,15 +1385,15 @@ CalculationDone:
                 ' A rejected correction restores the old values from the change history instead of
                 ' keeping the edited ones.
                 If AuthoId = AuthoIDEnum.Correction_Pass Then
-                    Reject = UpdateLimitOldValuesByRejection(BatchIdForPassReject, Acno, iLmtNo, iBranchId)
+                    Reject = UpdateLimitOldValuesByRejection(BatchIdForPassReject, Acno, iLmtNo, iBranchId) And Reject
                     oDChangeHistory.UpdateCorrectionBatch(BatchIdForPassReject, iBranchId, iSpr)
 
                 Else
-                    Reject = oD.InsertUpdateRecord(rsMain)
+                    Reject = oD.InsertUpdateRecord(rsMain) And Reject
                 End If
-                ' Only this credit line update decides the returned value; the save results above
-                ' are replaced by it.
-                Reject = UpdateCustomerCreditLine_PassRejEntry(AuthoId, TransactionPassRejectEnum.Reject)
+                ' The credit line update runs even when a step above failed, and a failure in
+                ' any step makes the returned value False.
+                Reject = UpdateCustomerCreditLine_PassRejEntry(AuthoId, TransactionPassRejectEnum.Reject) And Reject
 
             End If
 
