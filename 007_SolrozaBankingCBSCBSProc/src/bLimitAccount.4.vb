@@ -118,7 +118,7 @@ Partial Public Class bLimitAccount
             ' Compares the backing fields directly: the document renewal date must not fall before
             ' the limit's effective date.
             If Not IsDateNull(mvarDocRenewalDate) Then
-                If CDate(mvarDocRenewalDate) < CDate(mvarEffectiveDate) Then
+                If Not IsDateNull(mvarEffectiveDate) AndAlso CDate(mvarDocRenewalDate) < CDate(mvarEffectiveDate) Then
                     isValidGeneral = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0980") & "|"
                 End If
@@ -161,10 +161,12 @@ Partial Public Class bLimitAccount
                         objbTODEntryParameter = New bTODEntryParameter
                         If objbTODEntryParameter.GetRecord(LimitAc.AcType) Then
                             RateOfIntForTOD = objbTODEntryParameter.TotalLimitPer
-                            AmountTotalLimit = GetAcTotalLimit(Acno, CDate(strIssueDate), True)
-                            PresentlyAvailableAmount = GetAcTotalLimit(Acno, CDate(strIssueDate), False)
+                            If Not IsDateNull(strIssueDate) Then
+                                AmountTotalLimit = GetAcTotalLimit(Acno, CDate(strIssueDate), True)
+                                PresentlyAvailableAmount = GetAcTotalLimit(Acno, CDate(strIssueDate), False)
+                            End If
                             objDlimitAccount = New dLimitAccount
-                            If RateOfIntForTOD > 0 Then
+                            If RateOfIntForTOD > 0 AndAlso Not IsDateNull(strIssueDate) Then
                                 ' TOD cap as a percent of the presently available amount. Example:
                                 ' available 100000 at 10 gives a cap of 10000; existing total 8000
                                 ' plus Amount 3000 gives 11000, which exceeds the cap. With
@@ -221,7 +223,7 @@ Partial Public Class bLimitAccount
                                 End If
                             End If
                         Else
-                            ErrorStr = ErrorStr & "Please Set TOD Entry parameter"
+                            ErrorStr = ErrorStr & "Please Set TOD Entry parameter|"
                             isValidGeneral = False
                         End If
                     End If
