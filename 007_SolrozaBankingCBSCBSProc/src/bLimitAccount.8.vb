@@ -443,11 +443,11 @@ Partial Public Class bLimitAccount
             End With 'objLien
             If MarkLienForSecurity = True Then
                 objDeposit = New bDepositMaster
-                ' The deposit's lien amount is added to its current value, so several loan liens
-                ' on one deposit add up.
+                ' No active lien exists on the deposit at this point, so its lien amount is set
+                ' to this security amount.
                 If objDeposit.GetRecord(mFDAcNo, mDepositNumber, TrnFDOptionEnum.TrnFD_Lien, Nothing, 0, 0) Then
                     objDeposit.Lien = 1
-                    objDeposit.LienAmount = objDeposit.LienAmount + (mSecAmt)
+                    objDeposit.LienAmount = (mSecAmt)
                     objDeposit.InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
 
