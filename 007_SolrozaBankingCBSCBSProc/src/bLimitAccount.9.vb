@@ -277,6 +277,7 @@ Partial Public Class bLimitAccount
         Dim objIntRateMasterD As dIntRateMaster
         Dim lblnSuccess As Boolean
         Dim lintNewRate As Decimal
+        Dim ldtOldEndingDate As Object
         Try
             ' Only for accounts with a term deposit base code. lintNewRate is the rate compared
             ' below.
@@ -289,6 +290,7 @@ Partial Public Class bLimitAccount
                     ' starts on the working date, so the two periods do not overlap. For example,
                     ' a working date of the 15th ends the old row on the 14th.
                     If objIntRateMaster.Rate1 <> lintNewRate Then
+                        ldtOldEndingDate = objIntRateMaster.EndingDate
                         objIntRateMaster.EndingDate = CDate(pworkingDate).AddDays(-1)
                         objIntRateMaster.ModifiedDate = pworkingDate
                         ' The new row is inserted only if the old row was closed successfully.
@@ -304,7 +306,7 @@ Partial Public Class bLimitAccount
                                 ' both set to pblOperator.
                                 .Authorised = 0
                                 .StartingDate = pworkingDate
-                                .EndingDate = CDate("31-Dec-2025")
+                                .EndingDate = ldtOldEndingDate
                                 .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
                         End If
