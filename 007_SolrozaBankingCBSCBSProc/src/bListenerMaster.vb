@@ -202,7 +202,7 @@ Public Class bListenerMaster
             bFlag = objData.InsertUpdateRecord(rsMain)
             ' Properties are reloaded from the saved row only when the save reports success.
             If bFlag Then Call FillProperties()
-            If UpdateMode = DataUpdateEnum.Insert Then
+            If bFlag AndAlso UpdateMode = DataUpdateEnum.Insert Then
                 ' This runs after the reload, so Auto here is the value read back from the row.
                 ADDChangeHistory(9999, "listenermaster", "Auto", mvarAuto, "New Auto " & Auto, Auto, 0, EntryOpr, EntryOpr, 1, EntryNode, Auto, 0, Nothing, Nothing, 0)
             End If
