@@ -365,8 +365,8 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
 
     ''' <summary>
     ''' For Update, the record must have been loaded first, since FillRs overwrites row 0. For
-    ''' Insert, a new row is appended, but FillRs fills only row 0, so the new row is the one
-    ''' saved only when rsMain held no rows before.
+    ''' Insert, a new row is placed at position 0, so FillRs fills the new row and any loaded
+    ''' row is left as it was.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim dl As CBSData.dLoanAdvRecovery
@@ -379,7 +379,7 @@ Public Class bLoanAdvRecovery : Inherits BusinessCommon
                 GetRecord(0)
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
-                rsMain.Rows.Add(rsMain.NewRow)
+                rsMain.Rows.InsertAt(rsMain.NewRow, 0)
             End If
             FillRs()
             InsertUpdateRecord = dl.InsertUpdateRecord(rsMain)
