@@ -144,7 +144,7 @@ Public Class bLoanChargePattern
                 Me.GetRecord(SrNo, False)
 
                 Dim dr As DataRow = rsMain.NewRow()
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             Else
                 Me.GetRecord(SrNo, False)
             End If
