@@ -190,6 +190,7 @@ Public Class bLoanRebate
 				GetRecord = True
 			End If
 		Catch ex As Exception
+			Throw LANVOVEXError(ex, "GetRecord", g_modName)
 		Finally
 			mdLoanRebate = Nothing
 		End Try
