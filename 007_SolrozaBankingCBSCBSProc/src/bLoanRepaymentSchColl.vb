@@ -206,13 +206,16 @@ Public Class bLoanRepaymentSchColl
                                                         AccountOpeningProcessEnum.Other, Nothing)
                             ' Leaves after the first entry that gets a history row, so later
                             ' entries are not checked.
+                            fValue = True
                             GoTo Save_Exit
                         End If
                     End If
                 Next
             End With
+            fValue = True
 
 Save_Exit:
+            Save = fValue
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Save", g_modName)
         End Try
