@@ -462,8 +462,8 @@ Public Class bLoanRepaymentsSchedule
                     ' credit and payment date.
                     If pTrnAmount <= 0 Then Exit For
                     lCreditAmount = IIf(IsDBNull(dr("CreditAmount")), 0, dr("CreditAmount"))
-                    If dr("CreditAmount") > pTrnAmount Then
-                        dr("CreditAmount") = dr("CreditAmount") - pTrnAmount
+                    If lCreditAmount > pTrnAmount Then
+                        dr("CreditAmount") = lCreditAmount - pTrnAmount
                         dr("PaymentDate") = DBNull.Value
                         pTrnAmount = 0
                     Else
