@@ -743,9 +743,9 @@ Public Class bLoanTrnMurabaha
                    ' reload only if it is non-zero or non-empty.
                    .Rows(0).Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
                    .Rows(0).Item("AcNo") = IIf(AcNo = 0, DBNull.Value, AcNo)
-                   ' TrnDate is written as it stands, with no check for Nothing. FillProperties
+                   ' A TrnDate that was never set is written as DBNull. FillProperties
                    ' keeps a null TrnDate as DBNull.Value, so a loaded null goes back as null.
-                   .Rows(0).Item("TrnDate") = TrnDate
+                   .Rows(0).Item("TrnDate") = IIf(IsNothing(TrnDate), DBNull.Value, TrnDate)
                    .Rows(0).Item("AdvPayGLAc") = IIf(AdvPayGLAc = 0, DBNull.Value, AdvPayGLAc)
                    .Rows(0).Item("InsuranceGLAc") = IIf(InsuranceGLAc = 0, DBNull.Value, InsuranceGLAc)
                    .Rows(0).Item("PayorderGL") = IIf(PayorderGL = 0, DBNull.Value, PayorderGL)
