@@ -349,10 +349,9 @@ Public Class bLockerBranchParameter
                 GetRecord = True
             End If
         Catch ex As Exception
-            ' Unlike the other members, this method swallows errors. A False result means either
-            ' no row was found or the read failed. The properties keep their previous values in
-            ' both cases.
-            GetRecord = False
+            ' A read failure is passed on to the caller, so a False result means only that no
+            ' row was found.
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             dL = Nothing
         End Try
@@ -634,6 +633,10 @@ Public Class bLockerBranchParameter
                 If OldPenaltyAmount <> PenaltyAmount Then
                     bDataChanged = True
                     bch.AddChanges(BranchCode, iBatchID, "LockerBranchParameter", "PenaltyAmount", CStr(OldPenaltyAmount), "Old PenaltyAmount : " & CStr(OldPenaltyAmount), CStr(PenaltyAmount), "New PenaltyAmount : " & CStr(PenaltyAmount), BranchCode, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, OldNoOfLocker, 0, Val(OprNumber), Nothing)
+                End If
+                If OldLastAppropriationDate <> LastAppropriationDate Then
+                    bDataChanged = True
+                    bch.AddChanges(BranchCode, iBatchID, "LockerBranchParameter", "LastAppropriationDate", CStr(OldLastAppropriationDate), "Old LastAppropriationDate : " & CStr(OldLastAppropriationDate), CStr(LastAppropriationDate), "New LastAppropriationDate : " & CStr(LastAppropriationDate), BranchCode, 0, WorkingDate, LastCorrectionOpr, 0, 0, 0, DBNull.Value, OldNoOfLocker, 0, Val(OprNumber), Nothing)
                 End If
                 If OldPenaltyRateAppliedUpto <> PenaltyRateAppliedUpto Then
                     bDataChanged = True
