@@ -169,8 +169,8 @@ Public Class bLockerBranchSubPara
     End Sub
 
     ''' <summary>
-    ''' Returns True only when a row is found. No row, or any error from the data layer, gives False
-    ''' without raising, so callers cannot tell "not found" from a failure.
+    ''' Returns True only when a row is found. No row gives False; an error from the data layer is
+    ''' raised to the caller.
     ''' </summary>
     Public Function GETRECORD(ByVal BRANCHCODE As Integer, ByVal LOCKERTYPE As String, ByVal RentPeriod As Integer) As Boolean
         Dim MAINDB As CBSData.dLockerBranchSUBPara = Nothing
@@ -183,7 +183,7 @@ Public Class bLockerBranchSubPara
                 Exit Function
             End If
         Catch ex As Exception
-            GETRECORD = False
+            Throw LANVOVEXError(ex, "GETRECORD", G_MODNAME)
         Finally
             MAINDB = Nothing
         End Try
@@ -203,6 +203,7 @@ Public Class bLockerBranchSubPara
                 ' writes row 0, so the added row is the one saved only when this lookup returns no
                 ' rows; a found row would also overwrite the properties through FILLPROPERTIES.
                 GETRECORD(0, "", 0)
+                UPDATEMODE = Enums.EnumClass.DataUpdateEnum.Insert
                 DR = RSMAIN.NewRow()
                 RSMAIN.Rows.Add(DR)
             End If
