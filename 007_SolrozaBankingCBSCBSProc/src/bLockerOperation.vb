@@ -178,7 +178,7 @@ Public Class bLockerOperation : Inherits BusinessCommon
             End If
 
         Catch ex As Exception
-            GetRecord = False
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         Finally
             objData = Nothing
         End Try
