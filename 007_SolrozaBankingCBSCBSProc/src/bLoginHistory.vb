@@ -186,9 +186,10 @@ Public Class bLoginHistory
                 GetRecord(Auto_Renamed)
             End If
 
-            ' FillRs always writes Rows(0), so an insert assumes that the table held no row before
+            ' FillRs always writes Rows(0), so an insert first empties the table before adding
             ' this new one.
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 drTemp = rsMain.NewRow()
                 rsMain.Rows.Add(drTemp)
             End If
