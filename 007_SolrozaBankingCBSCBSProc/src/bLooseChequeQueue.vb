@@ -219,11 +219,12 @@ Public Class bLooseChequeQueue
         Try
             dLCQ = New dLooseChequeQueue
 
-            ' The new-record path reuses GetRecord(0) to get a table with the right columns.
+            ' The new-record path calls the data layer's GetRecord(0) to get a table with the right columns.
             ' FillRs fills Rows(0), so this path relies on that table having no rows. With no
             ' rows, FillProperties is skipped and the values set by the caller are kept.
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.InsertUpdate Then
-                GetRecord(0)
+                rsMain = dLCQ.GetRecord(0, Nothing)
+                If rsMain.Rows.Count <> 0 Then FillProperties()
                 ' This replaces any EntryDate set by the caller, and BranchCode must already be
                 ' set because the working date is looked up for that branch.
                 EntryDate = FetchWorkingDate(BranchCode)
