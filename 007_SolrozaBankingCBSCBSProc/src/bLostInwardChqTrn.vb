@@ -229,7 +229,7 @@ Public Class bLostInwardChqTrn
                 AuthoDate = IIf(IsDBNull(.Rows(0)("AuthoDate")), System.DBNull.Value, (.Rows(0)("AuthoDate")))
                 Authorised = (IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")))
                 Status = (IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")))
-                ReferStr = (IIf(IsDBNull(.Rows(0)("ReferStr")), 0, .Rows(0)("ReferStr")))
+                ReferStr = (IIf(IsDBNull(.Rows(0)("ReferStr")), "", .Rows(0)("ReferStr")))
                 HOInd = (IIf(IsDBNull(.Rows(0)("HOInd")), 0, .Rows(0)("HOInd")))
                 IsHOEntry = (IIf(IsDBNull(.Rows(0)("IsHOEntry")), 0, .Rows(0)("IsHOEntry")))
                 CurrencyCode = (IIf(IsDBNull(.Rows(0)("CurrencyCode")), "", .Rows(0)("CurrencyCode")))
@@ -334,10 +334,10 @@ Public Class bLostInwardChqTrn
             ' Or does not short-circuit, but both sides are safe to evaluate even when rsMain is
             ' Nothing.
             If (rsMain Is Nothing) Or (UpdateMode = DataUpdateEnum.Insert) Then
-                ' For an insert, the table is reloaded through GetRecord(0) to get one with the
-                ' record's columns. The row added below is the one FillRs writes when that table
-                ' comes back empty, because FillRs always fills Rows(0).
-                GetRecord(0)
+                ' For an insert, the table is reloaded through the data layer's GetRecord(0) to get
+                ' one with the record's columns. The row added below is the one FillRs writes when
+                ' that table comes back empty, because FillRs always fills Rows(0).
+                rsMain = objData.GetRecord(0, Nothing)
                 dr = rsMain.NewRow()
                 rsMain.Rows.Add(dr)
             End If
