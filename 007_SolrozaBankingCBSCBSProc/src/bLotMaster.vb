@@ -231,9 +231,9 @@ Public Class bLotMaster
         End Try
     End Sub
     ''' <summary>
-    ''' Returns True only when a row is found. No row, or any exception, gives False, and the
-    ''' properties then keep their previous values. When no row is found, rsMain is still replaced
-    ''' by the empty table.
+    ''' Returns True only when a row is found. No row gives False, and the properties then keep
+    ''' their previous values; an error from the data layer is raised to the caller. When no row
+    ''' is found, rsMain is still replaced by the empty table.
     ''' </summary>
     Public Function GetRecord(ByVal pBranchId As Integer, ByVal pLotDate As Object, ByVal pClgType As Short, ByVal pAuto As Integer, Optional ByRef sQuery As Object = Nothing) As Boolean
         Dim objTD As dLotMaster
@@ -246,7 +246,7 @@ Public Class bLotMaster
                 GetRecord = True
             End If
         Catch ex As Exception
-            GetRecord = False
+            Throw (LANVOVEXError(ex, "GetRecord", g_modName))
         Finally
             objTD = Nothing
         End Try
@@ -657,6 +657,7 @@ Public Class bLotMaster
         Try
             objClgTrans = New dClearingTransactions
             objLotData = New dLotMaster
+            MyBranch_AmtColl = Nothing
             If strAutoNos <> "" Then
                 strT = Split(strAutoNos, "|")
                 For i = 0 To UBound(strT) - 1
@@ -688,11 +689,11 @@ Public Class bLotMaster
                             Exit Function
                         End If
                         blnIsBrAmtPresent = False 'initialising it false to check the presence of Amt for specified branchId in MyBranch_AmtColl
-                        ' MyBranch_AmtColl is a class field, so it is reset to one empty slot only
-                        ' on the first entry. Later entries add to the slot of a matching branch
+                        ' MyBranch_AmtColl is a class field, so it is cleared before the loop and made
+                        ' one empty slot on the first lot found. Later lots add to the slot of a matching branch
                         ' or append a new slot. For lots of branch 5, 5 and 8 with amounts 100, 50
                         ' and 20 it ends as (5, 150) and (8, 20).
-                        If i = 0 Then
+                        If MyBranch_AmtColl Is Nothing Then
                             ReDim MyBranch_AmtColl(0)
                         Else
                             For j = 0 To UBound(MyBranch_AmtColl)
@@ -735,7 +736,7 @@ Public Class bLotMaster
                         LotBranchCityClgGlAc = objCities.RBIClgGLAc
                         LotBranchCityIndBrClgGlAc = objCities.BrClgGLAcForServBr
                         objDTN = New bDailyTransactions
-                        If LotBranchCityClgGlAc > 0 And LotBranchCityIndBrClgGlAc > 0 Then
+                        If LotBranchCityClgGlAc > 0 And LotBranchCityIndBrClgGlAc > 0 And Not MyBranch_AmtColl Is Nothing Then
                             'making cr entry in Rbi clg Gl ac for servicebr in Lotbranch city 
                             'to adjust its parent cr Bal
                             For i = 0 To UBound(MyBranch_AmtColl)
@@ -1058,11 +1059,11 @@ Public Class bLotMaster
                         rsLotMstr.Rows(0).Item("Reversed") = 1
                         rsLotMstr.Rows(0).Item("Status") = LotStatusEnum.LotReversed
                         lgResult = objLotData.InsertUpdateRecord(rsLotMstr)
-                        ' A failed save does not stop the loop or the data-layer reversal for that
-                        ' lot. The value returned is the last lot's save result, so an earlier
-                        ' failure is overwritten.
+                        ' A failed save returns False at once, before the data-layer reversal for
+                        ' that lot. Lots saved earlier in the loop stay marked reversed.
                         If Not lgResult Then
                             MarkLotAsReversedNew = False
+                            Exit Function
                         End If
 
                         'Transfering clearing transactions to Backup Tables
