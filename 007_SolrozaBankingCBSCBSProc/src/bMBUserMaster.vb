@@ -213,7 +213,8 @@ Public Class bMBUserMaster
         Dim objFunctions As New General.clsFunctions
         Try
             dr = rsMain.Rows(0)
-            If dr.RowState <> DataRowState.Added AndAlso IsDBNull(dr("Pin")) = False AndAlso dr("Pin") <> Pin Then IsPinChanged = True
+            If dr.RowState <> DataRowState.Added AndAlso IsDBNull(dr("Pin")) = False AndAlso (Pin = "" OrElse dr("Pin") <> objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)) Then IsPinChanged = True
+            Dim IsPinStamped As Boolean = Pin <> "" AndAlso (IsPinChanged OrElse IsDBNull(dr("Pin")))
 
             dr("CustID") = IIf(CustID = 0, DBNull.Value, CustID)
             dr("Pin") = IIf(Pin = "", DBNull.Value, Pin)
@@ -221,7 +222,7 @@ Public Class bMBUserMaster
             dr("IsPinPrinted") = IIf(IsPinPrinted = 0, DBNull.Value, IsPinPrinted)
             dr("NoofTimesPinPrinted") = IIf(NoofTimesPinPrinted = 0, DBNull.Value, NoofTimesPinPrinted)
             dr("NoofTimesPinChanged") = IIf(IsPinChanged = True, Val(CInt(NoofTimesPinChanged) & "") + 1, NoofTimesPinChanged)
-            dr("PinGeneratedDateTime") = VB6.Format(Now, "dd-MMM-yyyy HH:mm:ss")
+            If IsPinStamped Then dr("PinGeneratedDateTime") = VB6.Format(Now, "dd-MMM-yyyy HH:mm:ss")
             dr("Status") = IIf(Status = 0, DBNull.Value, Status)
             dr("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             dr("PinGeneratedOpr") = IIf(PinGeneratedOpr = 0, DBNull.Value, PinGeneratedOpr)
