@@ -292,7 +292,7 @@ Public Class bMFScheme
             dMFScheme = New CBSData.dMFScheme
             ' The Duplicate mode forces a fresh row even when a record is loaded, so the current
             ' property values are saved as a new record.
-            If (rsMain Is Nothing) Or (UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.enuDuplicateData) Then
+            If (rsMain Is Nothing) OrElse (rsMain.Rows.Count = 0) OrElse (UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.enuDuplicateData) Then
 
                 ' This is called only for the table layout. A code of 0 is expected to return no
                 ' rows, so the added row becomes row 0 for FillRs.
