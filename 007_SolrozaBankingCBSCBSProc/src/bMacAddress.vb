@@ -131,7 +131,7 @@ EventExitSub:
             ' Reads row 0 back, so AutoNo reflects the table after saving.
             FillProperties()
             mData = Nothing
-            Return True
+            Return InsertUpdateRecord
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName)
         End Try
