@@ -166,18 +166,19 @@ Public Class bMemberControl
 
         Try
             objMemberControl = New dMemberControl
-            ' With nothing loaded yet, the record is loaded by Code first. Code is narrowed to
-            ' Short here, so a value outside -32768 to 32767 raises an overflow.
+            ' With nothing loaded yet, the record is loaded by Code first; an insert takes only
+            ' the table and keeps the properties as set. GetRecord narrows Code to Short, so a
+            ' value outside -32768 to 32767 raises an overflow.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(Code)
+                If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain = objMemberControl.GetRecord(Code, "") Else GetRecord(Code)
             End If
 
             ' The table must already carry its columns from a load before NewRow, or the new row
             ' would have none to fill.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 r = rsMain.NewRow
-                rsMain.Rows.Add(r)
+                rsMain.Rows.InsertAt(r, 0)
             End If
 
             ' This has to run after any row is added, because it writes to Rows(0).

@@ -67,6 +67,26 @@ Public Class SharesJobTests
         Assert.False(line.FlashShareCapitalShortMsg(Pattern, 80000D, value, diff))
     End Sub
 
+    ' A second member control entered from the object that saved the first, or from a new object holding
+    ' the first's code, adds a record of its own with the values entered and leaves the first as saved.
+    <Fact>
+    Public Sub ASecondMemberControlInsertKeepsTheFirst()
+        Client.Run(AddressOf SecondInsertScenario)
+    End Sub
+
+    Private Shared Sub SecondInsertScenario()
+        Dim count As Func(Of Integer, Integer) = Function(soc) CInt(Rows("select count(*) from membercontrol where socactype = " & soc).Rows(0)(0))
+        Dim first As Integer = count(9051), second As Integer = count(9052)
+        Dim mc As New bMemberControl With {.BaseType = 5, .SocAcType = 9051, .MemACTYPE = 9050, .Currencycode = "INR"}
+        Assert.True(mc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        mc.SocAcType = 9052
+        Assert.True(mc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim code As Integer = CInt(Rows("select max(code) from membercontrol where socactype = 9051").Rows(0)(0))
+        mc = New bMemberControl With {.Code = code, .BaseType = 5, .SocAcType = 9052, .MemACTYPE = 9050, .Currencycode = "INR"}
+        Assert.True(mc.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal({first + 1, second + 2}, {count(9051), count(9052)})
+    End Sub
+
     ' A loan with two passed limits, each holding shares of its own script: the branch's drawing-power
     ' run (bCustoemerSharesDetails.UpdateDPToPartyAc) writes each limit's own stock value and drawing
     ' power (value less the limit's 20 % margin) to that limit, and reports success.
