@@ -102,8 +102,8 @@ Public Class bMinorHead
 			myDataObject = New Solroza.Banking.CBS.CBSData.dMinorHead
 			
 			
-			' rsMain starts as a new table, so this only applies if it was set to Nothing.
-			If rsMain Is Nothing Then
+			' rsMain starts as a new table without columns, so it is loaded here for them.
+			If rsMain Is Nothing OrElse rsMain.Columns.Count = 0 Then
 				rsMain = New DataTable
 				Call GetRecord(0)
 			End If
@@ -111,6 +111,7 @@ Public Class bMinorHead
 			If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
 				Dim dr As DataRow
 				dr = rsMain.NewRow
+				rsMain.Rows.InsertAt(dr, 0)
 			End If
 			Call FillRs()
 			i = myDataObject.InsertUpdateRecord(rsMain)
