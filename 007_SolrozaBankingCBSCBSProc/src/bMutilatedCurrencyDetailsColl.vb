@@ -201,7 +201,7 @@ Public Class bMutilatedCurrencyDetailsColl
                 If clsDetails.AutoNo = 0 Then
                     dr = rsData.NewRow
                 Else
-                    mRows = rsData.Select("AutoNo=" & clsDetails.AutoNo)
+                    mRows = rsData.Select("Auto=" & clsDetails.AutoNo)
                     If mRows.Length > 0 Then
                         dr = mRows(0)
                     Else
