@@ -216,6 +216,8 @@ Partial Public Class bNpaCal : Inherits BusinessCommon
             blnExcessDP = False
             blnStockRenDate = False
             blnCreditTrn = False
+            blnDueInterestChgRec = False
+            blnNPADATE = False
 
             objNPAReason = New biNPAReason
 
@@ -1006,8 +1008,8 @@ SkipOverDueInterest:
                 ' List-only mode appends one row and returns True before any NPA master,
                 ' provision, voucher or account marking is written. dtNPAList must then be
                 ' supplied and carry these columns. When no reason matched, list-only mode
-                ' does not return here and goes on to the branch at the end that reverses the
-                ' NPA master and provisions.
+                ' does not return here, skips the branch at the end that reverses the NPA
+                ' master and provisions, and returns True without writing.
                 Dim dtrNPAList As DataRow
                 dtrNPAList = dtNPAList.NewRow
                 dtrNPAList("Acno") = pAcno
@@ -1216,7 +1218,7 @@ SkipOverDueInterest:
                 dAcMast.MarkAccountNPA(pAcno, intNPARsnCode, pWorkingDate, 0, intNPARsnDrIntInd, intNpaSubCode)
                 dAcMast = Nothing
 
-            ElseIf blnNPADATE = False Then
+            ElseIf blnNPADATE = False And blnForOnlyCalculation = False Then
                 ' No reason matched. The current NPA master row is reversed with NormalDate
                 ' set to the working date, provisions under the current code are reversed, and
                 ' the account is unmarked before the arrears and indicator 3 vouchers are
