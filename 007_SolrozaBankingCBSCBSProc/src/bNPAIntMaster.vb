@@ -219,8 +219,8 @@ Public Class bNPAIntMaster
 	''' </summary>
 	Private Sub FillRs()
 		Try
-			' Always writes row 0 of the loaded table, whatever row was added last.
-			dr = rsMain.Rows(0)
+			' Writes the row just added to the loaded table, otherwise row 0.
+			If dr Is Nothing OrElse dr.Table IsNot rsMain OrElse dr.RowState <> DataRowState.Added Then dr = rsMain.Rows(0)
 			dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
 			dr("AcNo") = IIf(Acno = 0, System.DBNull.Value, Acno)
 			dr("ApplyDate") = ApplyDate
@@ -327,9 +327,9 @@ Public Class bNPAIntMaster
             g_dbu = New dNPAIntMaster
             rsTemp = New DataTable
             ' A row counts when amount minus received, reversed and waived is above zero. For
-            ' example, 500 - (200 + 0 + 100) = 200 counts. In SQL, a NULL in any of those columns
-            ' makes the difference NULL and leaves the row out.
-            l_sSql = "select min(effdate) as intunpaind from npaintmaster where amount -(amountrec + reverseamount + waiveamount) >0 and acno =" & Acno
+            ' example, 500 - (200 + 0 + 100) = 200 counts. A NULL in any of those columns
+            ' counts as zero.
+            l_sSql = "select min(effdate) as intunpaind from npaintmaster where amount -(coalesce(amountrec,0) + coalesce(reverseamount,0) + coalesce(waiveamount,0)) >0 and acno =" & Acno
             rsTemp = g_dbu.GetRecord(1, l_sSql)
             If rsTemp.Rows.Count Then
                 ' MIN always returns one row, so when nothing is unpaid this value is DBNull. The
@@ -383,9 +383,9 @@ Public Class bNPAIntMaster
 			g_dbu = New dNPAIntMaster
 			'if the recordset is nothing then get it
 			If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
-				' The table loaded here supplies the columns for the new row. If a row is found,
-				' FillProperties also overwrites the properties before FillRs reads them.
-				GetRecord(Auto_Renamed)
+				' The table loaded here supplies the columns for the new row. The properties are
+				' left as set by the caller.
+				rsMain = g_dbu.GetRecord(Auto_Renamed, Nothing)
 				dr = rsMain.NewRow
 				rsMain.Rows.Add(dr)
 			End If
