@@ -167,7 +167,7 @@ Public Class bNPAProvisionAcTypeMapping
             If UpdateMode = EnumClass.DataUpdateEnum.INSERT Then
                 Dim rsTemp As DataRow
                 rsTemp = rsMain.NewRow
-                rsMain.Rows.Add(rsTemp)
+                rsMain.Rows.InsertAt(rsTemp, 0)
             End If
             ' In update mode this overwrites row 0 of whatever GetRecord loaded last, so load
             ' the record before changing properties and saving.
