@@ -129,6 +129,7 @@ Public Class bNPASubCode
             If UpdateMode = EnumClass.DataUpdateEnum.INSERT Then
                 Dim rsTemp As DataRow
                 rsTemp = rsMain.NewRow
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsTemp)
             Else
                 ' This must run before FillRs, while row 0 still holds the stored Name to
