@@ -154,7 +154,7 @@ Partial Public Class bNewDate
                             If intIntNumber = 0 Then
                                 If objDaily.Accounts.AccountTypeBranch.InterestRatePattern Then deciRate = .FindRate(objDaily.Accounts.AccountTypeBranch.InterestRatePattern, .MaturityDate, dblrenewalPamt, .PeriodMonth, .PeriodDays, False)
                             Else
-                                deciRate = .FindRate(intIntNumber, .MaturityDate, Amount, .PeriodMonth, .PeriodDays, False)
+                                deciRate = .FindRate(intIntNumber, .MaturityDate, dblrenewalPamt, .PeriodMonth, .PeriodDays, False)
                             End If
 
                             ' A zero rate keeps the old rate. A higher rate is capped at the old
@@ -383,6 +383,7 @@ Partial Public Class bNewDate
         Exit Function
 
 ErrHandler:
+        CashierClos2Open = False
         'UPGRADE_NOTE: Object rsMain may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
         rsMain = Nothing
         Exit Function
