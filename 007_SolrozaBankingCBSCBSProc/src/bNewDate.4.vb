@@ -28,7 +28,7 @@ Partial Public Class bNewDate
             rsMaster = New bDepositMaster
 
             For i As Integer = 0 To rsMain.Rows.Count - 1
-                CurrentRecord = 1
+                CurrentRecord = i + 1
                 RaiseEvent Process("Processing " & rsMain.Rows(i).Item("AcNo") & "/" & rsMain.Rows(i).Item("DepositNumber"), _
                                   CurrentRecord, TotalRecords)
                 ' DoEvents runs on the calling thread between records so the form can repaint and
@@ -61,7 +61,7 @@ Partial Public Class bNewDate
                                 .DueInstallament += 1
                                 .InstallmentDueDate = DateAdd(DateInterval.Month, 3, .InstallmentDueDate)
                             End If
-                        ElseIf .InstallmentFrequency = 5 Then  'Half Yearly
+                        ElseIf .InstallmentFrequency = 5 Then  'Every two months
                             TmpInt = CInt(.PeriodMonth + .PeriodDays / 30)
                             If .DueInstallament < (TmpInt / 2) Then
                                 .DueInstallament += 1
