@@ -112,7 +112,7 @@ Partial Public Class bNewDate
                             NPACode = .NPACode
                         End If
                     End With
-                    RecordNo = intNature
+                    RecordNo = i
                     ErrMsg = "Processing " & rsMain.Rows(i)("AcNo") & " - " & Trim(AcName) & " Currency# " & objDaily.Accounts.CurrencyCode
                     RaiseEvent Process(ErrMsg, RecordNo, iCount)
                     ' The loop runs on the UI thread, so pumping messages keeps the form
@@ -271,6 +271,7 @@ Partial Public Class bNewDate
 
                         If PenalInterest <> 0 And objDaily.Accounts.AccountType.PenalInterestAccount <> 0 Then 'Penal Interest for OverDrawn Amount
                             If DrInterestInd <> 2 Then
+                                AcNo = CDbl(rsMain.Rows(i)("AcNo"))
                                 CreditDebit = 6
                                 Amount = PenalInterest
                                 Particulars = "TOD PenalInterest "
@@ -284,6 +285,7 @@ Partial Public Class bNewDate
                         End If
 
                         If AgainstClgInterest <> 0 And objDaily.Accounts.AccountType.AgainstClgInterestAccount <> 0 Then
+                            AcNo = CDbl(rsMain.Rows(i)("AcNo"))
                             CreditDebit = 6
                             Amount = AgainstClgInterest
                             Particulars = "TOD AgClgInterest "
