@@ -181,14 +181,14 @@ Partial Public Class bNewDate
         If Round < 1 Then ' For Paise
             'Only Fix works only with 0.01 values
             RoundOff = (Amountin - Fix(Amountin)) + Dim1
-            RoundOff = VB.Int(RoundOff * Dim2)
+            RoundOff = VB.Fix(RoundOff * Dim2)
             RoundOff = VB.Int((RoundOff / Dim2) * 100)
             RoundOff = (VB.Fix(Amountin) + (RoundOff / 100.0))
         Else
             ' For Round 1 and 12.37, 12.37 + 0.5 = 12.87 gives Int 12, which is 1200.1 with Int
             ' 1200, so the result is 12. The 0.1 absorbs binary-fraction error before Int.
             RoundOff = (Amountin + Dim1)
-            RoundOff = VB.Int(RoundOff * Dim2)
+            RoundOff = VB.Fix(RoundOff * Dim2)
             RoundOff = VB.Int(((RoundOff / Dim2) * 100) + 0.1)
             RoundOff = (RoundOff / 100.0)
         End If
@@ -337,7 +337,7 @@ Partial Public Class bNewDate
     End Sub
 
     Public Sub AmortiseInterestCharges()
-        ' On any error the remaining rows are dropped without UpdateRecord and the error is not
+        ' On any error the rows already marked are saved with UpdateRecord and the error is
         ' raised to the caller.
         On Error GoTo ErrLine
         TrnFieldINI()
@@ -395,7 +395,10 @@ Partial Public Class bNewDate
         rsMain = Nothing
         Exit Sub
 ErrLine:
+        Dim errEx As Exception = Err.GetException()
+        If rsMain IsNot Nothing Then objNewDate.UpdateRecord(rsMain)
         rsMain = Nothing
+        Throw LANVOVEXError(errEx, "AmortiseInterestCharges", gModuleName)
     End Sub
     Public Sub MinBalanceCharges()
         Dim BankPara As bBankParameters
