@@ -266,6 +266,7 @@ Partial Public Class bNewDate
         On Error GoTo 0
         Exit Function
 ERR_PROC:
+        AddFDInPrintQ = False
         objFDReprint = Nothing
     End Function
 
@@ -300,8 +301,8 @@ ERR_PROC:
         objActype = New bAccountType
         With objActype
             If Not .GetRecord(lngNPAAcType, Me.gAcCurrency(pAcno)) Then
-                ' The only path that sets poutErrMsg. Every other failure returns 0 with no
-                ' message.
+                ' Apart from runtime errors, the only path that sets poutErrMsg. Every other
+                ' failure returns 0 with no message.
                 poutErrMsg = "NPA Account Type Is InValid"
                 GetNPAInterestCrAc = 0
                 GoTo EXIT_PROC
@@ -385,6 +386,7 @@ EXIT_PROC:
         On Error GoTo 0
         Exit Function
 ERR_PROC:
+        poutErrMsg = Err.Description
         objActype = Nothing
         objAc = Nothing
     End Function
@@ -436,6 +438,7 @@ ERR_PROC:
 
                 End If
             Catch ex As Exception
+                Throw
             End Try
 
             'Bullion Stocks
