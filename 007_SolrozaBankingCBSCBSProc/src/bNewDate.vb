@@ -184,6 +184,7 @@ Partial Public Class bNewDate
 
                                 RecordExists = objDaily.Accounts.GetRecord(AcNo, Nothing, 0, 0, True, True)
                                 If RecordExists = True Then
+                                    LedgerNumber = objDaily.Accounts.Ledger
                                     DailyTransaction(True)
                                 End If
                             Else
@@ -286,6 +287,7 @@ Partial Public Class bNewDate
                             Rem Debit the Dep. Account with Principal + Int payment.
 
                             AcNo = .Acno
+                            LedgerNumber = objDaily.Accounts.Ledger
                             ' The debit is principal less part withdrawals, while the renewed
                             ' deposit is opened for NetPayable. The difference, the interest, is
                             ' reinvested.
@@ -299,13 +301,15 @@ Partial Public Class bNewDate
                             TransferBatchNumber = 0
                             TDBatchNumber = 0
 
-                            DailyTransaction(False)
+                            RecordExists = DailyTransaction(False)
+                            If RecordExists = False Then Continue For
 
                             ' The day-begin flag is set only for this save and cleared right
                             ' after.
                             objDaily.blnFromDayBegin = True
-                            objDaily.SaveDepositTransaction(0, False, 0)
+                            RecordExists = objDaily.SaveDepositTransaction(0, False, 0)
                             objDaily.blnFromDayBegin = False
+                            If RecordExists = False Then Continue For
 
                             ' The deposit is reloaded after the save before the renewal values are
                             ' worked out.
