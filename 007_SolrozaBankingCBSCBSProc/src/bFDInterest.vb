@@ -307,7 +307,6 @@ Partial Public Class bFDInterest
         Dim CurCode As String
         Dim tmpFrBrnch As Int32
         Dim TmpFrAcType As Int32
-        Dim _tmpDrCurr As Decimal
         Dim drCurr As DataRow
         Try
             objAcTypeData = New dAccountType
@@ -340,10 +339,9 @@ Partial Public Class bFDInterest
                 ' A null currency code is passed on as an empty string.
                 CurCode = IIf(IsDBNull(drCurr("CurrencyCode")), "", drCurr("CurrencyCode"))
                 If objAcType.GetRecord(TmpFrAcType, CurCode) Then
-                    ' And binds tighter than Or, so the Deposit base type is tested only together
-                    ' with the fixed scheme code. Recurring, daily and capital schemes pass on
-                    ' their scheme nature alone.
-                    If objAcType.BaseType = BaseTypeEnum.Deposit And objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote Then
+                    ' Only deposit base types of a fixed, recurring, daily or capital scheme are
+                    ' processed.
+                    If objAcType.BaseType = BaseTypeEnum.Deposit AndAlso (objAcType.SchemeNature = vcFixedDeposit Or objAcType.SchemeNature = vcReccuring Or objAcType.SchemeNature = vcDailyDeposit Or objAcType.SchemeNature = vcCapitalNote) Then
                         IsFloatingFD = objAcType.IsFloatingFD
                         ' Reset for every scheme/currency row, because the loop below leaves it at
                         ' ToBranchCode + 1. If FromBranchCode is greater than ToBranchCode, no
@@ -471,7 +469,7 @@ Partial Public Class bFDInterest
                                     mvarBrSchemeTotal = vCurBrProvision
                                     RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0646"))
                                     If vblnIsCalledFromDayBegin Then
-                                        PostAcForProv(_tmpDrCurr, tmpFrBrnch, False, 0)
+                                        PostAcForProv(vCurBrProvision, tmpFrBrnch, False, 0)
                                     Else
                                         ' The old branch-scheme provision gathered during the
                                         ' account loop is passed so the posting can account for
@@ -524,6 +522,7 @@ Partial Public Class bFDInterest
                 Return True
             End If
             RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
+            Return True
 
         Catch Ex As Exception
             ' Any failure is rethrown wrapped with the method and module names. Branches already
