@@ -45,10 +45,8 @@ Partial Public Class bFDInterest
                 ' every lookup below.
                 GCurrency = IIf(IsDBNull(row.Item("CurrencyCode")), "", row.Item("CurrencyCode"))
                 If objAcType.GetRecord(lActype, GCurrency) Then
-                    ' Operator precedence binds And before Or, so the BaseType = 6 check
-                    ' applies only to nature "F"; natures "R", "D" and "C" pass whatever their
-                    ' base type.
-                    If (objAcType.BaseType) = 6 And objAcType.SchemeNature = "F" Or objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "D" Or objAcType.SchemeNature = "C" Then
+                    ' Only base type 6 (deposit) with nature "F", "R", "D" or "C" is processed.
+                    If (objAcType.BaseType) = 6 AndAlso (objAcType.SchemeNature = "F" Or objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "D" Or objAcType.SchemeNature = "C") Then
 
                         IsFloatingFD = objAcType.IsFloatingFD
 
