@@ -73,7 +73,6 @@ Partial Public Class bFDInterest_Old
     Private vlngDailyScrollId As Integer
     Private vlngTDBatchNumber As Integer
     Private vnTotDistAmt As Decimal
-    Private vCurVchAmt As Decimal
 
     Private vCurOldBrSchProvAmount As Decimal
 
@@ -421,12 +420,11 @@ Partial Public Class bFDInterest_Old
                                 If vCurBrProvision <> 0 Then
                                     mvarBrSchemeTotal = vCurBrProvision
                                     RaiseEvent InfoMsg(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0646"))
-                                    ' The day-begin path posts vCurVchAmt with no old
-                                    ' provision amount. The other path posts the branch
-                                    ' provision with the previous provision amount passed
-                                    ' along.
+                                    ' The day-begin path posts the branch provision with no
+                                    ' old provision amount. The other path posts it with the
+                                    ' previous provision amount passed along.
                                     If vblnIsCalledFromDayBegin Then
-                                        Call PostAcForProv(vCurVchAmt, vBrCode, False, 0)
+                                        Call PostAcForProv(vCurBrProvision, vBrCode, False, 0)
                                     Else
                                         Call PostAcForProv(vCurBrProvision, vBrCode, True, vCurOldBrSchProvAmount)
                                     End If
@@ -480,7 +478,7 @@ Partial Public Class bFDInterest_Old
 
             RaiseEvent InfoMsg(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0648"))
 
-            Exit Function
+            Return True
         Catch ex As Exception
             ' Any failure is rethrown wrapped with the method and module name, so postings
             ' already made for earlier branches are not undone here.
