@@ -187,6 +187,21 @@ Public Class DepositJobTests
         Client.Run(AddressOf TransferScenario)
     End Sub
 
+    <Fact>
+    Public Sub AnFDInterestRunThatEndsNormallyReportsSuccess()
+        Client.Run(AddressOf RunResultScenario)
+    End Sub
+
+    ' A provision run of FD type 20 over a branch code that holds no accounts (both interest classes) posts
+    ' nothing and ends with its completion message: it reports success.
+    Private Shared Sub RunResultScenario()
+        Const Empty As Integer = 9998
+        Assert.True(New bFDInterest With {.IsForProvision = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Empty, .ToBranchCode = Empty,
+            .IntDate = WorkingDate, .WorkingDate = WorkingDate, .Operator_Renamed = 1}.CalculateInt())
+        Assert.True(New bFDInteresEVBEFEN With {.IsForProvision = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Empty, .ToBranchCode = Empty,
+            .IntDate = WorkingDate, .WorkingDate = WorkingDate, .Operator_Renamed = 1}.CalculateInt())
+    End Sub
+
     ' At the deposit branch (DailyDepositJobTests.Br): an SB account funded with 20000 from a GL head by
     ' transfer; two FDs of 12 months on pattern 16, each entered with its deposit row and credited by a
     ' passed transfer from the SB account: 10000 made today, 5000 made 7 months ago. Both balances follow.
