@@ -76,6 +76,8 @@ Partial Public Class bFDInterest_Old
                 ' vnTotDistAmt is reset for each deposit because the day begin update passes it to
                 ' UpdateDepositMst.
                 vnTotDistAmt = 0
+                IsMature = False
+                dtClosedDeposits = Nothing
                 If Not mvarIsAcRangeActive OrElse (TmpLIntRefNum >= mvarFromDeposit And TmpLIntRefNum <= mvarToDeposit) Then
                     If objDeposit.GetRecord(pAcNo, TmpLIntRefNum, 0, Nothing, 0, 0.0F) Then
                         If objDeposit.IsFwdChqIssued <> 1 Then
@@ -167,11 +169,12 @@ Partial Public Class bFDInterest_Old
                                 End If
 
                                 Prov = TodaysProv
-                                ' Whole months are counted with DateDiff, which counts calendar
-                                ' month boundaries, and Prov is the start moved on by that many
-                                ' months.
+                                ' Whole months are counted with DateDiff, one fewer when the start
+                                ' moved on by that many months would pass the end date, and Prov
+                                ' is the start moved on by that many months.
                                 If objDeposit.PeriodMonth <> 0 Then
                                     TmpFDPeriod = CShort(DateDiff(DateInterval.Month, TodaysProv, TempProvDate))
+                                    If DateAdd(DateInterval.Month, TmpFDPeriod, TodaysProv) > TempProvDate Then TmpFDPeriod = TmpFDPeriod - 1
                                 End If
                                 If TmpFDPeriod <> 0 Then
                                     Prov = DateAdd(DateInterval.Month, TmpFDPeriod, TodaysProv)
@@ -357,6 +360,7 @@ Partial Public Class bFDInterest_Old
                                         IntProjection.InsertUpdateRecord(dtClosedDeposits)
                                         IntProjection = Nothing
                                     End If
+                                    If Acc.AcNo <> pAcNo Then Acc.GetRecord(pAcNo, Nothing, 0, 0.0F, True, True)
                                 End If
 
                                 ' A projection row is written only for datacenter runs that are
@@ -375,7 +379,7 @@ Partial Public Class bFDInterest_Old
                                     End With
                                 End If
 
-                                If vCurIntProv <> 0 Then
+                                If Math.Round(TmpApplyProvAmount, 2) <> 0 Then
                                     With objDeposit
                                         TmpStr = ""
                                         mvarRecordCntr = mvarRecordCntr + 1
