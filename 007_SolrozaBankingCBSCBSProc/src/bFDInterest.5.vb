@@ -221,7 +221,7 @@ Partial Public Class bFDInterest
                         If BlnResp = True Then
                             With objTrans
                                 If vInt = 1 Then
-                                    .CrDr = EnumClass.TransactionNatureEnum.Debit
+                                    .CrDr = If(blnIsVchCrUsed, EnumClass.TransactionNatureEnum.Credit, EnumClass.TransactionNatureEnum.Debit)
                                     .Particulars = " Paid A/c - Agg. Interest Provision for Branch " & pBrCode & " Scheme : " & objDeposit.Scheme
                                 Else
                                     .CrDr = EnumClass.TransactionNatureEnum.Credit
@@ -232,7 +232,7 @@ Partial Public Class bFDInterest
                                 .AcNo = vAcPaid
                                 .DepositNumber = 0
                                 .TrnDate = Me.WorkingDate
-                                .Amount = pCurAmt
+                                .Amount = If(vInt = 1, pCurAmt, vCurAmt)
                                 .VoucherType = EnumClass.VoucherTypesEnum.TransferVoucher ' Transfer Voucher
                                 .VoucherTakenFrom = EnumClass.ModuleTypesEnum.FixedDeposit
                                 .OperatorID = Me.Operator_Renamed
