@@ -515,6 +515,7 @@ NextItm:
                             objDailyTrn.AcNo = lIntPayableAcno
                         Else
                             objDailyTrn.AcNo = pAcNo
+                            objDailyTrn.DepositNumber = objDeposit.DepositNumber
                         End If
                         objDailyTrn.Amount = TotalAmount
                         objDailyTrn.CrDr = TransactionNatureEnum.Debit
