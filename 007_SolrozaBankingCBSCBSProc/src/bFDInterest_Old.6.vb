@@ -339,6 +339,7 @@ Partial Public Class bFDInterest_Old
                                                 mRecoverableint = Math.Abs(pCurAmt)
                                             End If
                                         End With
+                                        Exit For
                                     Else
                                         ' Each share is the current amount times the percentage
                                         ' over 100, computed in Decimal. For example, 950 at
