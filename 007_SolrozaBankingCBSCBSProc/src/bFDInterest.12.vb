@@ -155,7 +155,7 @@ Partial Public Class bFDInterest
                         If vblnIsCalledFromDayBegin Then
                             .Particulars = " Interest Paid for AcNo :" & mvarFromAc & "/" & mvarFromDeposit & " Day-Begin"
                         Else
-                            .Particulars = " Interest Paid from AcNo :" & mvarFromAc & "/" & mvarFromDeposit & mvarToAc & "/" & mvarToDeposit
+                            .Particulars = " Interest Paid from AcNo :" & mvarFromAc & "/" & mvarFromDeposit & " to " & mvarToAc & "/" & mvarToDeposit
                         End If
                     ElseIf pGLPLAcNoFor = 2 Then
                         .AcNo = pIntPayRecAcc
@@ -207,7 +207,7 @@ Partial Public Class bFDInterest
                     .EntryNode = mvarNodeid
                     .AuthorisationNode = mvarNodeid
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-
+                        PostForCummPaidApplyForTDSCloseAc = True
                     End If
                 End With
             End If
