@@ -242,8 +242,8 @@ Partial Public Class bFDInterest
                             If objAccount.SchemeNature = "D" Then
 
                                 d = CDate(dtProvDate)
-                                ' Every day from provision start through the period end, both ends
-                                ' included, adds to the total.
+                                ' Each month from provision start through the period end adds a
+                                ' month's interest (rate/1200) to the total.
                                 Do While d <= dtTillDate1
 
                                     IntDate1 = d.AddMonths(1)
@@ -255,7 +255,7 @@ Partial Public Class bFDInterest
 
                                     vnTotIntAmt = vnTotIntAmt + vnBal * objDeposit.InterestRate / 1200
 
-                                    d = d.AddDays(1)
+                                    d = IntDate1
                                 Loop
 
                             ElseIf blnIsPreMaturity = True Then
