@@ -17,6 +17,7 @@ Public Class DepositJobTests
     Private Const Br As Integer = DailyDepositJobTests.Br
     Friend Const FundsHead As Double = 9999001001601
     Private Const PayableHead As Double = 9999001001602 ' FD type 20's interest payable head (starting data)
+    Private Const PaidHead As Double = 9999001001603 ' and its interest paid head
 
     <Fact>
     Public Sub AnFDRatePatternGivesTheRateOfItsSlab()
@@ -281,6 +282,47 @@ Public Class DepositJobTests
         ' A TD account's balance is its open deposit rows: none is left (the newer FD's account keeps its own).
         Assert.False(New bAcClosing().IsLiveDeposit(fds(1)))
         Assert.True(New bAcClosing().IsLiveDeposit(fds(0)))
+    End Sub
+
+    <Fact>
+    Public Sub ANewMonthEndsProvisionMovesThePaidHeadAgainstThePayableHead()
+        Client.Run(AddressOf ReprovisionScenario)
+    End Sub
+
+    ' An FD of 5000 made 7 months ago, provided for at 31-Oct and again at 30-Nov: the second run books the
+    ' new provision and reverses the old one on the payable head, and the paid head takes each leg at its own
+    ' amount, so it moves by the payable head's change the other way. The deposit is closed after, pass or
+    ' fail, so later runs at the branch do not see it.
+    Private Shared Sub ReprovisionScenario()
+        EnterRatePattern()
+        DailyDepositJobTests.OpenBranch()
+        OpenHead(FundsHead, "J16 FD FUNDS", Br)
+        Dim cust As Integer = NewCustomer(Br, "ASHA ROY")
+        Dim sb As Double = OpenAccountAt(Br, "ASHA ROY", 10, cust, Checker(), True)
+        GovernmentJobTests.Transfer(Br, FundsHead, sb, 5000D, "J16 FUNDS")
+        Dim opened As Date = WorkingDate.AddMonths(-7)
+        Dim fd As Double = OpenAccountAt(Br, "ASHA ROY", 20, cust, Checker(), True)
+        Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = 5000D, .DepositDate = opened,
+            .DateOfDeposit = opened, .ProvisionDate = opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 7.5D, .MaturityDate = opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = 5375D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        OpenByTransfer(sb, fd, 5000D)
+        Try
+            For Each monthEnd In {#10/31/2026#, #11/30/2026#}
+                Dim payable As Decimal = Balance(PayableHead, True), paid As Decimal = Balance(PaidHead, True)
+                Dim run As New bFDInterest With {.IsForProvision = True, .PartyEffect = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Br,
+                    .ToBranchCode = Br, .IntDate = monthEnd, .WorkingDate = WorkingDate, .Operator_Renamed = 1}
+                run.CalculateInt()
+                Dim moved As Decimal = Balance(PayableHead, True) - payable
+                Assert.NotEqual(0D, moved)
+                Assert.Equal(-moved, Balance(PaidHead, True) - paid)
+            Next
+        Finally
+            Dim done As New bDepositMaster
+            Assert.True(done.GetRecord(fd, 1))
+            done.Status = EnumClass.AccountStatusEnum.AccountClosed
+            Assert.True(done.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        End Try
     End Sub
 
     ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
