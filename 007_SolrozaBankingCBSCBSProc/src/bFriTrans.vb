@@ -548,7 +548,9 @@ Next_n1:
                     ' Taken before the account lookup and reused unchanged for the head-office
                     ' leg.
                     Amount = Math.Abs(Rs.Item("total"))
-                    If objDaily.Accounts.GetRecord(Acno) = True Then
+                    ' The head-office account is checked first, so a row whose head-office
+                    ' account is missing posts neither leg.
+                    If objDaily.Accounts.GetRecord(CodeHO) AndAlso objDaily.Accounts.GetRecord(Acno) = True Then
                         For Nn1 = 1 To Rec19
                             If Rs.Item("Acno") = acnos(Nn1) Then
                                 Particulars = "Transfer to HO"
@@ -569,8 +571,8 @@ Next_n1:
                                 DailyTransaction()
                                 Particulars = "Transfer from " & Rs.Item("Acno")
                                 Acno = CodeHO
-                                ' If the head-office account is not found, the account leg is
-                                ' already posted and this row gets no head-office leg.
+                                ' The head-office account was found before the account leg
+                                ' posted; this reloads it for the head-office leg.
                                 If objDaily.Accounts.GetRecord(Acno) = False Then Exit For
 
                                 CreditDebit = 3
