@@ -324,12 +324,12 @@ Public Class bForwardIntChq
 
             If rsMain Is Nothing Then
                 rsMain = New DataTable()
-                GetRecord(Auto_Renamed)
+                rsMain = d.GetRecord(Auto_Renamed, "", Nothing)
 
             End If
 
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
-                rsMain.Rows.Add(rsMain.NewRow())
+                rsMain.Rows.InsertAt(rsMain.NewRow(), 0)
             End If
 
             Call FillRs()
