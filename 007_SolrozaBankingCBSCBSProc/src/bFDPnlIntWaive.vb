@@ -408,6 +408,7 @@ Public Class bFDPnlIntWaive
 
 		Try
 			IsValid = True
+            ErrorStr = ""
             rsDeposit = New bDepositMaster
 
             ' A separate instance is used so that GetRecord does not overwrite this object's
