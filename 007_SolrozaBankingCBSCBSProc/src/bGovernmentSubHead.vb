@@ -239,9 +239,10 @@ Public Class bGovernmentSubHead
         Dim glPresent As Boolean
         Dim objAccounts As bAccounts = New bAccounts
         Try
-            ' Messages end with "|". The Code check starts ErrorStr afresh, and the later checks
-            ' append to it.
+            ' Messages end with "|". ErrorStr is cleared first, and the later checks append to
+            ' it.
             IsValid = True
+            ErrorStr = ""
             If Code = 0 Then
                 IsValid = False
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0706") & "|"
