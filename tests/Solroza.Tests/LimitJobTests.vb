@@ -169,6 +169,18 @@ Public Class LimitJobTests
         Assert.True(cancel.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Assert.True(New bFrozenLimit().PassRejectForCancel(frzAuto, 2, EnumClass.TransactionPassRejectEnum.Pass))
         Assert.Equal(0D, frzRead.GetFrozenLimit(adv, 1))
+        ' A second freeze, passed and then marked for cancel on the same object: the save records the cancel
+        ' request (status 9, back to unauthorised for its approval).
+        Dim frz2 As New bFrozenLimit With {.BranchCode = LoanJobTests.Br, .Acno = adv, .LimitNo = 1, .FrozenFrom = wd,
+            .FrozenUpto = wd.AddMonths(1), .FrozenAmount = 2000D, .Operator_Renamed = 1}
+        Assert.True(frz2.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim frz2Auto As Integer = CInt(frz2.GetAvailableListByAcno_LmtNo(adv, 1).Rows(0)("auto"))
+        Dim same As New bFrozenLimit
+        Assert.True(same.PassReject(frz2Auto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        same.MarkForCancel = True
+        Assert.True(same.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(frz2.GetRecord(frz2Auto))
+        Assert.Equal({9S, 0S}, {frz2.Status, frz2.Authorised})
     End Sub
 
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
