@@ -165,9 +165,9 @@ Public Class bIWChqImage
                 ' chunks starting at 1, 5001 and 10001, and the last chunk holds 2000 characters.
                 tmpImage = Mid(myImage, tmpPtr + 1, conChunkSize)
                 If ImageType = 1 Then
-                    rsMain.Rows(0).Item("FrontSide").AppendChunk(tmpImage)
+                    rsMain.Rows(0).Item("FrontSide") = IIf(tmpPtr = 0, "", rsMain.Rows(0).Item("FrontSide")) & tmpImage
                 ElseIf ImageType = 2 Then
-                    rsMain.Rows(0).Item("BackSide").AppendChunk(tmpImage)
+                    rsMain.Rows(0).Item("BackSide") = IIf(tmpPtr = 0, "", rsMain.Rows(0).Item("BackSide")) & tmpImage
                 End If
                 tmpPtr = tmpPtr + conChunkSize
             Loop
@@ -194,23 +194,23 @@ Public Class bIWChqImage
                     myImage = DBNull.Value
                     Exit Sub
                 End If
-                tmpSize = rsMain.Rows(0).Item("FrontSide").ActualSize
+                tmpSize = Len(rsMain.Rows(0).Item("FrontSide"))
             ElseIf ImageType = 2 Then
                 If IsDBNull(rsMain.Rows(0).Item("BackSide")) Then
                     myImage = DBNull.Value
                     Exit Sub
                 End If
-                tmpSize = rsMain.Rows(0).Item("BackSide").ActualSize
+                tmpSize = Len(rsMain.Rows(0).Item("BackSide"))
             End If
 
             ' Starting from an empty string lets each chunk be joined on. Reads run ceiling(size /
-            ' 5000) times, so an ActualSize of 12000 takes three reads.
+            ' 5000) times, so a length of 12000 takes three reads.
             myImage = ""
             Do Until tmpPtr >= tmpSize
                 If ImageType = 1 Then
-                    tmpImage = rsMain.Rows(0).Item("FrontSide").GetChunk(conChunkSize)
+                    tmpImage = Mid(rsMain.Rows(0).Item("FrontSide"), tmpPtr + 1, conChunkSize)
                 ElseIf ImageType = 2 Then
-                    tmpImage = rsMain.Rows(0).Item("BackSide").GetChunk(conChunkSize)
+                    tmpImage = Mid(rsMain.Rows(0).Item("BackSide"), tmpPtr + 1, conChunkSize)
                 End If
                 myImage = myImage & tmpImage
                 tmpPtr = tmpPtr + conChunkSize
