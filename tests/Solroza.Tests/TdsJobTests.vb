@@ -125,6 +125,8 @@ Public Class TdsJobTests
         Assert.True(passed.GetRecord(TaxCode, WorkingDate))
         Assert.Equal(1S, passed.Authorised)
 
+        ' A pass of a tax code with no pattern authorises nothing and says so.
+        Assert.False(New bITaxPattern().PassReject(2, TaxCode + 1000S, WorkingDate, EnumClass.TransactionPassRejectEnum.Pass))
         Dim it As New bITaxPattern
         If it.GetRecord(TaxCode, WorkingDate) Then Return
         it = New bITaxPattern With {.ITAXNo = TaxCode, .ITAXRate = 10, .Limit = 10000D, .StartingDate = WorkingDate,
