@@ -268,7 +268,7 @@ Public Class bWesternUnionTrn
             With rsMain
                 Auto = IIf(IsDBNull(.Rows(0).Item("Auto")), DBNull.Value, .Rows(0).Item("Auto"))
                 TrnDate = IIf(IsDBNull(.Rows(0).Item("TrnDate")), DBNull.Value, .Rows(0).Item("TrnDate"))
-                BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), DBNull.Value, .Rows(0).Item("BranchCode"))
+                BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
                 ' IIf evaluates both of its arguments, so the column is read twice whatever its
                 ' value.
                 AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo"))
