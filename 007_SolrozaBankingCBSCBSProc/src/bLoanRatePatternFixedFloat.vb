@@ -239,8 +239,8 @@ Err_handle:
                 oLoanRepaySchedule.DeleteExistingSchd(objAccount.Acno, objAccount.DueInstalment + lNumberofinst + 1)
             End If
             If GenerateNewSchd = True Then
-                ' This is set before the pass below because PPmt uses it as the total number
-                ' of periods.
+                ' This is the new total number of instalments, saved by UpdateLoanInfo after
+                ' the pass below.
                 objAccount.NumberOfInst = lNumberofinst + objAccount.DueInstalment
                 bResult = New DataTable
                 bResult = oLoanRepaySchedule.GetList(objAccount.Acno)
@@ -259,13 +259,13 @@ Err_handle:
                             ' The value is written back to the in-memory row so that the
                             ' balance carried to the next row is the filled one.
                             drData!BalancePrincipal = oLoanRepaySchedule.BalancePrincipal
-                            ' PPmt gives the principal part of payment SerialNo when
-                            ' dRemPrinciple is repaid over NumberOfInst periods. It raises an
-                            ' error when SerialNo is outside 1 to NumberOfInst. Int drops the
+                            ' PPmt gives the principal part of payment SerialNo - DueInstalment
+                            ' when dRemPrinciple is repaid over lNumberofinst periods. It raises
+                            ' an error when that position is outside 1 to lNumberofinst. Int drops the
                             ' fraction and interest absorbs it. At 12, serial 1 of 36 on
                             ' 100000 has principal 2321.43, which becomes 2321, so an amount
                             ' of 3321.43 leaves 1000.43 as interest.
-                            oLoanRepaySchedule.PrincipleBreakUp = Int(PPmt((pRate / 1200), oLoanRepaySchedule.SerialNo, objAccount.NumberOfInst, -dRemPrinciple))
+                            oLoanRepaySchedule.PrincipleBreakUp = Int(PPmt((pRate / 1200), oLoanRepaySchedule.SerialNo - objAccount.DueInstalment, lNumberofinst, -dRemPrinciple))
                             oLoanRepaySchedule.interest = oLoanRepaySchedule.Amount - oLoanRepaySchedule.PrincipleBreakUp
                             oLoanRepaySchedule.InsertUpdateRecord(2)
                         End If
