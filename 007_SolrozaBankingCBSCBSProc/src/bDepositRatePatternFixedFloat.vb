@@ -276,7 +276,7 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                             ' Int drops the fraction of the principal part, for example 864.5
                             ' becomes 864, and the interest below takes the remainder, so
                             ' principal plus interest always equals the row amount.
-                            objRepaySch.PrincipleBreakUp = Int(PPmt(pRate / 1200, objRepaySch.SerialNo, objLnDetails.NumberOfInst, -pBalanceAmount))
+                            objRepaySch.PrincipleBreakUp = Int(PPmt(pRate / 1200, objRepaySch.SerialNo - objLnDetails.DueInstalment, lNumberOfInst, -pBalanceAmount))
                             objRepaySch.interest = objRepaySch.Amount - objRepaySch.PrincipleBreakUp
                             Call objRepaySch.InsertUpdateRecord(DataUpdateEnum.Update)
                         End If
