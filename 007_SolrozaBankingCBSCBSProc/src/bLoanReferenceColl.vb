@@ -235,7 +235,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
                     objLoanReference.Status = .Item(lngCnt).Status
                     objLoanReference.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     ' A new record is logged once as a whole rather than field by field.
-                    If RecordChanges Then objChangeHist.AddChanges(.Item(lngCnt).BranchCode, lngAuthUserID, "LoanReference", "Status", "New Record", "New Record", "New Record", "LoanReference:" & objLoanReference.RefName, .Item(lngCnt).Auto, 0, strEffDate, lngUserID, 0, 0, 0, DBNull.Value, objLoanReference.AcNo, 0, Enums.EnumClass.AccountOpeningProcessEnum.AdminMails, Nothing)
+                    If RecordChanges Then objChangeHist.AddChanges(.Item(lngCnt).BranchCode, lngAuthUserID, "LoanReference", "Status", "New Record", "New Record", "New Record", "LoanReference:" & objLoanReference.RefName, objLoanReference.AcNo, 0, strEffDate, lngUserID, 0, 0, 0, DBNull.Value, objLoanReference.Auto, 0, Enums.EnumClass.AccountOpeningProcessEnum.AdminMails, Nothing)
 
                 End If
             Next
