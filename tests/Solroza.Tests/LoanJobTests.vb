@@ -10,7 +10,8 @@ Imports Solroza.Banking.CBS.Enums
 ' the code's disbursement voucher (transfer) within that drawing power, recorded on the schedule so a
 ' second call pays nothing; the first EMI repaid from SB,
 ' marked on the schedule with its interest/principal split and the principal due read back; a
-' pre-closure of the rest entered.
+' pre-closure of the rest entered; a second loan with two instalments due refitted by a fixed-then-floating
+' rate change.
 ' The accounts are kept at branch 1019, a copy of branch 1001 on line.
 Public Class LoanJobTests
 
@@ -149,6 +150,28 @@ Public Class LoanJobTests
         Assert.True(pcBack.GetRecord(pc.Auto_Renamed))
         Assert.Equal(left, pcBack.Amount)
         Assert.True(pcBack.CheckAcNoExitsInPrecloser(CLng(loan)))
+
+        ' A fixed-then-floating rate change at 12% refits a second loan's schedule with two instalments
+        ' due: the principal of the instalments still to come adds up to the principal not yet due.
+        Dim fx As Double = OpenAccount("RAVI KUMAR", LoanType, 100000D)
+        Dim fxd As New bLoanDetails With {.Acno = fx, .BranchCode = Br, .Principle = 100000D, .NumberOfInst = 12,
+            .InstFrequency = 1, .InstallmentType = 1, .InstalmentAmount = 8334D, .LoanType = 0,
+            .FirstInstDate = WorkingDate.AddMonths(1), .NextInstDate = WorkingDate.AddMonths(3),
+            .LoanMaturityDate = WorkingDate.AddMonths(12)}
+        Assert.True(fxd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        For i As Integer = 1 To 12
+            fxd.MyLoanRepaymentSchColl.NewLoanRepaymentSch()
+            With fxd.MyLoanRepaymentSchColl.MyLoanRepaymentSch
+                .SerialNo = i : .InstalmentDate = WorkingDate.AddMonths(i) : .InstalmentType = 0 : .Operator_Renamed = 1
+            End With
+            Assert.True(fxd.MyLoanRepaymentSchColl.Add())
+        Next
+        Assert.True(fxd.UpdateLoanRepaySch(EnumClass.DataUpdateEnum.Insert))
+        Dim duePrincipal As Decimal = CDec(New bLoanRepaymentsSchedule().GetList(fx).Compute("Sum(PrincipleBreakUp)", "SerialNo <= 2"))
+        Assert.True(New dLoanDetails().UpdateLoanInfo(fx, 8334D, 12, 2, 2, WorkingDate.AddMonths(3), 0D, 0D, duePrincipal))
+        Assert.True(New bLoanRatePatternFixedFloat().GenerateNewSchd(fx, 1, 12D))
+        Dim toCome As Decimal = CDec(New bLoanRepaymentsSchedule().GetList(fx).Compute("Sum(PrincipleBreakUp)", "SerialNo > 2"))
+        Assert.InRange(100000D - duePrincipal - toCome, 0D, 20D)
 
         ' The fixed-then-floating rate patterns are listed from their table.
         Assert.NotNull(New bLoanRatePatternFixedFloat().GetList())
