@@ -235,6 +235,8 @@ Partial Public Class bNpaCal
             blnExcessDP = False
             blnStockRenDate = False
             blnCreditTrn = False
+            blnDueInterestChgRec = False
+            blnNPADATE = False
 
             intLmtRenewalPrd = 0
             intDocRenewalPrd = 0
