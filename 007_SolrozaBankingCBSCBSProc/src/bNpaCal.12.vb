@@ -233,6 +233,7 @@ Partial Public Class bNpaCal
             blnStockRenDate = False
             blnCreditTrn = False
             blnCanbeNPA = False
+            blnDueInterestChgRec = False
 
             intLmtRenewalPrd = 0
             intDocRenewalPrd = 0
