@@ -111,12 +111,15 @@ Partial Public Class bNewDate
                             TransferBatchNumber = 0
                             TDBatchNumber = 0
 
-                            DailyTransaction(False)
+                            If DailyTransaction(False) = False Then Continue For
 
                             ' The flag is raised only for the closing entries of the old deposit
                             ' and cleared before the new deposit's credit.
                             objDaily.blnFromDayBegin = True
-                            objDaily.SaveDepositTransaction(CDec(0), False, 0)
+                            If objDaily.SaveDepositTransaction(CDec(0), False, 0) = False Then
+                                objDaily.blnFromDayBegin = False
+                                Continue For
+                            End If
 
                             'For FD with Int. Trf Fy Indirect, TDS is not Deducted, So No need to deduct only fully interest is sausfied
                             If Not (Val(rsMain.Rows(intCount).Item("RenewWithInterest") & "") = 1) And isvalid Then 'Indirect Trf for Disccinned FD is allowed only for last fly of Int.. All other non prev renewal / FDDiscontiued cases credit pending interest non cumm FD acc
