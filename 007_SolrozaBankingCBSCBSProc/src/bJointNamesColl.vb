@@ -188,10 +188,11 @@ Public Class bJointNamesColl
                     If .Item(intCounter).Auto_Renamed <> 0 Then
                         'existing records
                         Call objJN.GetRecord(.Item(intCounter).BranchCode, .Item(intCounter).Auto_Renamed)
-                        ' Compares with the stored row at the same position, so both lists must
-                        ' keep the same order. A position past the stored count yields an empty
-                        ' bJointNames from Item. Only CustNo and Status changes cause an update.
-                        If (.Item(intCounter).CustNo <> clsJointNamesColl.Item(intCounter).CustNo) Or (.Item(intCounter).Status <> clsJointNamesColl.Item(intCounter).Status) Then
+                        ' Compares with the stored row that has the same Auto_Renamed value. When
+                        ' none is found an empty bJointNames is used. Only CustNo and Status
+                        ' changes cause an update.
+                        Dim objOld As bJointNames = FindStored(clsJointNamesColl, CType(.Item(intCounter), bJointNames))
+                        If (.Item(intCounter).CustNo <> objOld.CustNo) Or (.Item(intCounter).Status <> objOld.Status) Then
                             'if records are changed
                             objJN.BranchCode = .Item(intCounter).BranchCode
                             objJN.AcNo = .Item(intCounter).Acno
@@ -203,10 +204,10 @@ Public Class bJointNamesColl
                             Call objJN.InsertUpdateRecord(DataUpdateEnum.Update)
                             If Me.RecordChanges = True Then
                                 'Insert into change history
-                                If .Item(intCounter).Status <> clsJointNamesColl.Item(intCounter).Status Then
+                                If .Item(intCounter).Status <> objOld.Status Then
                                     'Status has changed
                                     strColName = "Status"
-                                    objChanges.OldValue = CStr(clsJointNamesColl.Item(intCounter).Status)
+                                    objChanges.OldValue = CStr(objOld.Status)
                                     objChanges.OldDesc = "Active"
                                     objChanges.NewValue = CStr(.Item(intCounter).Status)
                                     ' Status 9 is written to the history as Deleted; any other new
@@ -219,8 +220,8 @@ Public Class bJointNamesColl
                                 Else
                                     strColName = "CustNo"
                                     'Unchanged so old remains old
-                                    objChanges.OldValue = CStr(clsJointNamesColl.Item(intCounter).CustNo)
-                                    objChanges.OldDesc = "Old Cust No : " & clsJointNamesColl.Item(intCounter).CustNo
+                                    objChanges.OldValue = CStr(objOld.CustNo)
+                                    objChanges.OldDesc = "Old Cust No : " & objOld.CustNo
                                     objChanges.NewValue = CStr(.Item(intCounter).CustNo)
                                     objChanges.NewDesc = "New Cust No : " & .Item(intCounter).CustNo
                                 End If
@@ -258,6 +259,15 @@ Public Class bJointNamesColl
             objChanges = Nothing
             objRN = Nothing
         End Try
+    End Function
+    Private Function FindStored(ByVal coll As bJointNamesColl, ByVal objItem As bJointNames) As bJointNames
+        Dim objOld As bJointNames
+        For Each objOld In coll
+            If objOld.Auto_Renamed = objItem.Auto_Renamed Then
+                Return objOld
+            End If
+        Next
+        Return New bJointNames
     End Function
     ''' <summary>
     ''' Stops at the first failing holder and sets strError; an empty list is valid once the account
