@@ -205,7 +205,7 @@ Public Class bLoanODChargesHistory
             End If
             If UpdateMode = DataUpdateEnum.Insert Then
                 Dim RSNewRow As DataRow = rsMain.NewRow
-                rsMain.Rows.Add(RSNewRow)
+                rsMain.Rows.InsertAt(RSNewRow, 0)
             End If
             ' FillRs writes only the first row of rsMain.
             Call FillRs()
