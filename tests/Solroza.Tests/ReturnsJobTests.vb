@@ -133,6 +133,39 @@ Public Class ReturnsJobTests
         Assert.Equal(95000.0, added.CurrYearApprovedBudget)
     End Sub
 
+    ' A KPI's value for one factor is shown and the next factor is added from it: the shown one stays
+    ' as it was. A value then saved for the first factor on a fresh object is stored as set.
+    <Fact>
+    Public Sub AKPIFactorAddedAfterOneIsShownLeavesTheShownOneAsItWas()
+        Client.Run(AddressOf KPIEntryScenario)
+    End Sub
+
+    Private Shared Sub KPIEntryScenario()
+        Dim kpi As New bKPIMst With {.Description = "CD RATIO", .Frequency = 4, .IndustryDate = #12/1/2026#,
+                                     .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+        Assert.True(kpi.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim first As New bKPIEntry With {.KPIMstCode = kpi.Code, .KPIFactor = 1, .Desirable = 1, .Unit = 1, .Industryvalue = 70D,
+                                         .Ourvalue = 65D, .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+        Assert.True(first.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+
+        Dim screen As New bKPIEntry
+        Assert.True(screen.GetRecord(kpi.Code, 1))
+        screen.KPIFactor = 2 : screen.Ourvalue = 68D
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim shown As New bKPIEntry, added As New bKPIEntry
+        Assert.True(shown.GetRecord(kpi.Code, 1))
+        Assert.Equal(65D, shown.Ourvalue)
+        Assert.True(added.GetRecord(kpi.Code, 2))
+        Assert.Equal(68D, added.Ourvalue)
+
+        Dim edit As New bKPIEntry With {.KPIMstCode = kpi.Code, .KPIFactor = 1, .Desirable = 1, .Unit = 1, .Industryvalue = 70D,
+                                        .Ourvalue = 66D, .EntryDate = #12/14/2026#, .EntryOpr = 1, .EntryNode = 3}
+        Assert.True(edit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim edited As New bKPIEntry
+        Assert.True(edited.GetRecord(kpi.Code, 1))
+        Assert.Equal(66D, edited.Ourvalue)
+    End Sub
+
     <Fact>
     Public Sub ACMSAgentAndPickupPointArePassedAndTheirDailyCollectionsEnteredAndAuthorised()
         Client.Run(AddressOf CollectionScenario)
