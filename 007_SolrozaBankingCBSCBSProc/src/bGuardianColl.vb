@@ -1,7 +1,7 @@
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' In-memory list of iGuardian items. Each item's key is its 1-based position at the time it was
-''' added, as a string.
+''' added, as a string, or the next number no item holds.
 ''' </summary>
 Public Class bGuardianColl
     Inherits BusinessCommon

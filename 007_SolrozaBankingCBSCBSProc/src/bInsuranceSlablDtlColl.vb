@@ -10,8 +10,8 @@ Partial Public Class bInsuranceSlablDtlColl
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bInsuranceSlablDtlColl"
 
     ''' <summary>
-    ''' Members are kept in a 1-based Collection, keyed by their position as text at the time they
-    ''' were added.
+    ''' Members are kept in a 1-based Collection, keyed by the first free number from their position
+    ''' as text at the time they were added.
     ''' </summary>
     Private mcolInsuranceSlabDtl As New Collection               ' To keep property values.
     Private blnInsUpdInPool As Boolean 'If Inserted or Updated Record in POOL than True
