@@ -295,7 +295,7 @@ Partial Public Class bIntApply
                 rsAcMst = objDInt.GetRecordSet(vSql)
 
                 ' Pairs with no qualifying accounts post nothing and write no acknowledgement.
-                If rsAcMst Is Nothing Or rsAcMst.Rows.Count <= 0 Then
+                If rsAcMst Is Nothing OrElse rsAcMst.Rows.Count <= 0 Then
                     GoTo NextOne
                 End If
 
@@ -376,6 +376,7 @@ Partial Public Class bIntApply
                 ' number was obtained. For a single qualifying account, its AcNo is recorded;
                 ' otherwise 0 is recorded.
                 If IntAppFrom > 0 Then
+                    llngTDBatchNumber = 0
                     If Not (objDailyTrans Is Nothing) Then llngTDBatchNumber = objDailyTrans.TDBatchNumber
                     If llngTDBatchNumber > 0 Then
                         If rsAcMst.Rows.Count = 1 Then
