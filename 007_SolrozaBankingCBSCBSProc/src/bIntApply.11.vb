@@ -70,6 +70,8 @@ Partial Public Class bIntApply
                 myrow = rsAcType.Select("code = " & dr("code") & " and currencycode = '" & dr("currencycode") & "'")
                 If myrow.Length > 0 Then
                     drAcType = myrow(0)
+                Else
+                    GoTo NextRow
                 End If
 
                 If myBankNature = EnumClass.BankNatureEnum.FENSANOR Then
