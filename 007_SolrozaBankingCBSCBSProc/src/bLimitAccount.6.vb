@@ -19,6 +19,7 @@ Partial Public Class bLimitAccount
 
             lCustNo = gCustomerID(pAcNo)
             If GetRecord(pAcNo, pLimitNo) = True Then
+                Pass = True
 
                 ' A row flagged 5 is finalised here: status goes to 9, its amount is released from
                 ' the credit line, and no schedules are built. Reject only clears the flag for
@@ -47,7 +48,7 @@ Partial Public Class bLimitAccount
                     rsMain.Rows(0).Item("Authorised") = 0
                     rsMain.Rows(0).Item("CorrSpr") = pSpr
                     rsMain.Rows(0).Item("AuthorisationNode") = lAuthorisationNode
-                    Pass = objDTrans.InsertUpdateRecord(rsMain)
+                    Pass = objDTrans.InsertUpdateRecord(rsMain) And Pass
                     ' The change history is written with 1 here, and Reject writes 0 for the same
                     ' call.
                     UpdateChangeHistory(Me.BranchCode, "LimitAccount", Me.Acno, pSpr, 1, lAuthorisationNode, Me.Acno, Me.LimitNumber, Nothing)
@@ -62,7 +63,7 @@ Partial Public Class bLimitAccount
                         ' The used amount drops by this limit's Amount only when the customer's
                         ' credit line record is found.
                         objCustCL.UsedAmount = objCustCL.UsedAmount - Amount
-                        Pass = objCustCL.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                        Pass = objCustCL.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) And Pass
                     End If
                     objCustCL = Nothing
 
@@ -71,17 +72,17 @@ Partial Public Class bLimitAccount
                         If Me.StockFreq > 0 Then
 
 
-                            Pass = GenerateStockSchedule(mSecEffDate:=pSecEffDate)
+                            Pass = GenerateStockSchedule(mSecEffDate:=pSecEffDate) And Pass
 
 
                         End If
                         If Me.InspFreq > 0 Then
-                            Pass = GenerateInspectionSchedule()
+                            Pass = GenerateInspectionSchedule() And Pass
                         End If
 
                         If GetBankNature() = EnumClass.BankNatureEnum.BankOfDhaka Or GetBankNature = 20 Then
                             If Me.ReviewFreq > 0 Then
-                                Pass = GenerateReviewSchedule()
+                                Pass = GenerateReviewSchedule() And Pass
                             End If
                         End If
 
@@ -90,7 +91,7 @@ Partial Public Class bLimitAccount
                             ' charge account.
                             If mvarProcessingChgAmt <> 0 And mvarProcessingChgAcNo <> 0 Then
                                 Dim objLoan As New bLoanDetails
-                                Pass = objLoan.GenerateChargesVoucher(FetchWorkingDate(mvarBranchCode), mvarAcno, 1, mvarProcessingChgAmt, pSpr, lAuthorisationNode, mvarBranchCode, mvarProcessingChgAcNo)
+                                Pass = objLoan.GenerateChargesVoucher(FetchWorkingDate(mvarBranchCode), mvarAcno, 1, mvarProcessingChgAmt, pSpr, lAuthorisationNode, mvarBranchCode, mvarProcessingChgAcNo) And Pass
                                 objLoan = Nothing
                             End If
 
@@ -103,7 +104,7 @@ Partial Public Class bLimitAccount
                             If Me.ReviewFreq > 0 Then
                                 'IS EXIT RECORD IN REVIEW SCHEDULE?
                                 If Me.CheckAlreadyExitRecord(Me.Acno, Me.LimitNumber) = False Then
-                                    Pass = GenerateReviewSchedule()
+                                    Pass = GenerateReviewSchedule() And Pass
                                 End If
 
                             End If
@@ -112,8 +113,8 @@ Partial Public Class bLimitAccount
                     End If
 
                     ' The credit line is updated before the row is marked authorised and saved.
-                    ' Pass ends up holding the result of the last call made, not of every step.
-                    Pass = UpdateCustCreditLine_PassRejEntry(pAuthoId, EnumClass.TransactionPassRejectEnum.Pass, lCustNo)
+                    ' Pass is False when any step, or the save below, fails.
+                    Pass = UpdateCustCreditLine_PassRejEntry(pAuthoId, EnumClass.TransactionPassRejectEnum.Pass, lCustNo) And Pass
 
                     rsMain.Rows(0).Item("Authorised") = 0
 
@@ -133,7 +134,7 @@ Partial Public Class bLimitAccount
 
                     ' This single save persists Authorised 0 together with the supervisor fields
                     ' set just above.
-                    Pass = objDTrans.InsertUpdateRecord(rsMain)
+                    Pass = objDTrans.InsertUpdateRecord(rsMain) And Pass
 
 
                     If pAuthoId = EnumClass.AuthoIDEnum.Limit_Acc_Security Then
@@ -194,11 +195,12 @@ Partial Public Class bLimitAccount
             lCustNo = gCustomerID(pAcNo)
             lAuthorisationNode = AuthorisationNode
             If GetRecord(pAcNo, pLimitNo) = True Then
+                Reject = True
                 If Me.Authorised = 5 Then
                     rsMain.Rows(0).Item("Authorised") = 0
                     rsMain.Rows(0).Item("CorrSpr") = pSpr
                     rsMain.Rows(0).Item("AuthorisationNode") = lAuthorisationNode
-                    Reject = objDTrans.InsertUpdateRecord(rsMain)
+                    Reject = objDTrans.InsertUpdateRecord(rsMain) And Reject
                 Else
 
 
@@ -213,18 +215,18 @@ Partial Public Class bLimitAccount
                         ' The old values are read from the batch before MarkhistoryAutho marks
                         ' that batch rejected. UpdateLimitOldValuesByRejection also saves rsMain,
                         ' which is why this branch has no separate InsertUpdateRecord.
-                        Reject = UpdateLimitOldValuesByRejection(Me.BatchIdForPassReject, pAcNo, pLimitNo, pBranchId)
+                        Reject = UpdateLimitOldValuesByRejection(Me.BatchIdForPassReject, pAcNo, pLimitNo, pBranchId) And Reject
                         objChgHist.MarkhistoryAutho(BatchIdForPassReject, pBranchId, pSpr, lAuthorisationNode, True, Nothing, Nothing, Nothing, "")
-                        Reject = ReverseOldSecurityDataValues(pAcNo, pLimitNo, CorrectionID)
+                        Reject = ReverseOldSecurityDataValues(pAcNo, pLimitNo, CorrectionID) And Reject
                     Else
                         ' For a new limit, the security data status is set to 9 before the limit
                         ' row itself is saved.
-                        Reject = UpdateSecurityDataStatusRejectNewLimit(pAcNo, pLimitNo)
-                        Reject = objDTrans.InsertUpdateRecord(rsMain)
+                        Reject = UpdateSecurityDataStatusRejectNewLimit(pAcNo, pLimitNo) And Reject
+                        Reject = objDTrans.InsertUpdateRecord(rsMain) And Reject
                         UpdateChangeHistory(Me.BranchCode, "LimitAccount", pAcNo, pSpr, 0, lAuthorisationNode, Me.Acno, Me.LimitNumber, Nothing)
                     End If
 
-                    Reject = UpdateCustCreditLine_PassRejEntry(pAuthoId, EnumClass.TransactionPassRejectEnum.Reject, lCustNo)
+                    Reject = UpdateCustCreditLine_PassRejEntry(pAuthoId, EnumClass.TransactionPassRejectEnum.Reject, lCustNo) And Reject
                 End If
             End If
         Catch ex As Exception
