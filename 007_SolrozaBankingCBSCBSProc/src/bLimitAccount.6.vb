@@ -264,7 +264,9 @@ Partial Public Class bLimitAccount
                             ' rsMain, so it must equal the column index. Codes with no matching
                             ' column are skipped silently.
                             If Count = drOldVal.Item("FieldCode") Then
-                                Me.rsMain.Rows(0).Item(Count) = drOldVal.Item("OldValue")
+                                ' RecordChanges logs a null column as an empty old value; it
+                                ' restores null, as a numeric or date column takes no "".
+                                Me.rsMain.Rows(0).Item(Count) = IIf((drOldVal.Item("OldValue") & "") = "", DBNull.Value, drOldVal.Item("OldValue"))
                                 Exit For
                             End If
                         Next
