@@ -28,6 +28,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
             If pCurAmt = 0 Then
                 Exit Function
             End If
+            PostForCummPartyApplyForCloseAc = True
             With objTxns
                 '    ** Setting the Properties in DB object to Post int
                 .CrDr = TransactionNatureEnum.Debit
@@ -106,7 +107,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                     PostForCummPartyApplyForCloseAc = False
                 End If
 
-                If PostForCummPartyApplyForCloseAc Then
+                If Not PostForCummPartyApplyForCloseAc Then
                 ElseIf pIsTDSEntry = 1 Then
                     ' Tax entry on the interest payable GL, made only when that GL is separate
                     ' from the deposit GL.
@@ -176,6 +177,8 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                     ' particulars of the balancing entries.
                     vDiscription = ""
 
+                    ' ** Adding interest for RD Account in Interest Applied Case
+                    pCurAmt += pCurAmtOverInt
                     For vIndex = 0 To UBound(vMulAcNo)
                         ' Accounts that cannot be read or are closed are skipped, and so is the
                         ' deposit's own account.
@@ -184,12 +187,9 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                                 GoTo NextRecord
                             End If
 
-                            ' ** Adding interest for RD Account in Interest Applied Case
-                            pCurAmt += pCurAmtOverInt
-                            ' The share is worked out in Single, so large amounts keep only about
-                            ' seven significant digits; 900 at 25 percent gives 225. Percentages
-                            ' are not checked to total 100.
-                            vDistAmt = CType(CType(pCurAmt, Single) * vMulIRate(vIndex) / 100, Decimal)
+                            ' The share is worked out in Decimal; 900 at 25 percent gives 225.
+                            ' Percentages are not checked to total 100.
+                            vDistAmt = pCurAmt * CDec(vMulIRate(vIndex)) / 100
                             .CrDr = TransactionNatureEnum.Debit
                             .AcNo = vMulAcNo(vIndex)
                             .TrnType = 21
