@@ -116,10 +116,10 @@ Partial Public Class bFDInterest
                 lblnallowIntOnPartMth = False
             End If
             lStartDt = pStDt
-            ' New Date throws if the configured day does not exist in pStDt's month. Later months
-            ' come from AddMonths, which clamps the day.
+            ' If the configured day does not exist in pStDt's month, that month's last day is
+            ' used, e.g. 30 for 31 in April. Later months come from AddMonths, which clamps the day.
             If lMinProductDay > 0 Then
-                lStartDt = New Date(lStartDt.Year, lStartDt.Month, lMinProductDay)
+                lStartDt = New Date(lStartDt.Year, lStartDt.Month, Math.Min(CInt(lMinProductDay), Date.DaysInMonth(lStartDt.Year, lStartDt.Month)))
             End If
             ' For bank nature 11, each month's minimum balance is capped at the installments due
             ' up to pEndDt. InterestAmount is added when InterestIndicator = 1. The count is taken
@@ -157,9 +157,9 @@ Partial Public Class bFDInterest
                     ' LDay must hold month lengths at indexes 1 to 12 before this runs.
                     lEndDt = New Date(lStartDt.Year, lStartDt.Month, LDay(lStartDt.Month))
                 End If
-                ' Because the test is >=, a month ending exactly on pEndDt is also dropped when
-                ' part months are not allowed. CalcRDDepInt uses > and keeps such a month whole.
-                If lEndDt >= pEndDt Then
+                ' As in CalcRDDepInt, the test is >, so a month ending exactly on pEndDt is kept
+                ' whole; only a later month end is a part month.
+                If lEndDt > pEndDt Then
                     If lblnallowIntOnPartMth Then
                         lEndDt = pEndDt
                     Else
@@ -262,7 +262,7 @@ Partial Public Class bFDInterest
                 End If
 
                 If lMinProductDay > 0 Then
-                    lStartDt = New Date(lStartDt.Year, lStartDt.Month, lMinProductDay)
+                    lStartDt = New Date(lStartDt.Year, lStartDt.Month, Math.Min(CInt(lMinProductDay), Date.DaysInMonth(lStartDt.Year, lStartDt.Month)))
                 End If
 
                 ldecCalcInt = 0
