@@ -111,9 +111,9 @@ Partial Public Class bFDInteresEVBEFEN
 
             mLoopFromDate = pStDt
 
-            ' MinimumProductDay moves the start to that day of the start month. The day must exist
-            ' in that month or CDate throws.
-            If mMinProdDay > 0 Then mLoopFromDate = CDate(CDate(mLoopFromDate).Year & "/" & CDate(mLoopFromDate).Month & "/" & mMinProdDay)
+            ' MinimumProductDay moves the start to that day of the start month, or to the month's
+            ' last day when that month is shorter, e.g. 30 for 31 in April.
+            If mMinProdDay > 0 Then mLoopFromDate = CDate(CDate(mLoopFromDate).Year & "/" & CDate(mLoopFromDate).Month & "/" & Math.Min(CInt(mMinProdDay), Date.DaysInMonth(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month)))
 
             Do While mLoopFromDate <= pEndDt
 
@@ -197,8 +197,8 @@ BMonth:
 
             mLoopFromDate = pStDt
 
-            ' New Date throws if MinimumProductDay does not exist in the start month.
-            If mMinProdDay > 0 Then mLoopFromDate = New Date(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month, mMinProdDay)
+            ' A MinimumProductDay beyond the start month's length takes that month's last day.
+            If mMinProdDay > 0 Then mLoopFromDate = New Date(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month, Math.Min(CInt(mMinProdDay), Date.DaysInMonth(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month)))
 
 
             Do While mLoopFromDate <= pEndDt
