@@ -239,7 +239,8 @@ Public Class bLooseChequeBook
             ' Loading key 0 gives a table with the right columns. FillRs always writes Rows(0), so
             ' the added row is only the one filled when that load returns no rows.
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
-                Call GetRecord(0)
+                rsMain = pData.GetRecord(0)
+                If rsMain.Rows.Count <> 0 Then FillProperties()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
