@@ -19,7 +19,6 @@ Partial Public Class bFDInterest
         Dim lRsAccCode As DataTable = New DataTable
         Dim GCurrency As String = ""
         Dim vCurOldCummProvision As Decimal
-        Dim arrIBOACC As Decimal
         Dim row As DataRow = Nothing
 
         Try
@@ -46,10 +45,8 @@ Partial Public Class bFDInterest
                 ' every lookup below.
                 GCurrency = IIf(IsDBNull(row.Item("CurrencyCode")), "", row.Item("CurrencyCode"))
                 If objAcType.GetRecord(lActype, GCurrency) Then
-                    ' Operator precedence binds And before Or, so the BaseType = 6 check
-                    ' applies only to nature "F"; natures "R", "D" and "C" pass whatever their
-                    ' base type.
-                    If (objAcType.BaseType) = 6 And objAcType.SchemeNature = "F" Or objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "D" Or objAcType.SchemeNature = "C" Then
+                    ' Only base type 6 (deposit) with nature "F", "R", "D" or "C" is processed.
+                    If (objAcType.BaseType) = 6 AndAlso (objAcType.SchemeNature = "F" Or objAcType.SchemeNature = "R" Or objAcType.SchemeNature = "D" Or objAcType.SchemeNature = "C") Then
 
                         IsFloatingFD = objAcType.IsFloatingFD
 
@@ -104,7 +101,7 @@ Partial Public Class bFDInterest
                                     mvarBrSchemeTotal = vCurBrProvision
                                     RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0646"))
                                     If vblnIsCalledFromDayBegin Then  'reversal of provision will not happen since cumm will be rollovered
-                                        PostAcForProv(arrIBOACC, lBrCode, False, 0)
+                                        PostAcForProv(vCurBrProvision, lBrCode, False, 0)
                                     Else
                                         PostAcForProv(vCurBrProvision, lBrCode, True, vCurOldBrSchProvAmount)
                                     End If
@@ -135,6 +132,7 @@ Partial Public Class bFDInterest
 
             RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
 
+            CalculateIntFromCalculation = True
             Exit Function
 
         Catch ex As Exception

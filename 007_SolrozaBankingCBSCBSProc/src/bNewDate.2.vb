@@ -111,12 +111,15 @@ Partial Public Class bNewDate
                             TransferBatchNumber = 0
                             TDBatchNumber = 0
 
-                            DailyTransaction(False)
+                            If DailyTransaction(False) = False Then Continue For
 
                             ' The flag is raised only for the closing entries of the old deposit
                             ' and cleared before the new deposit's credit.
                             objDaily.blnFromDayBegin = True
-                            objDaily.SaveDepositTransaction(CDec(0), False, 0)
+                            If objDaily.SaveDepositTransaction(CDec(0), False, 0) = False Then
+                                objDaily.blnFromDayBegin = False
+                                Continue For
+                            End If
 
                             'For FD with Int. Trf Fy Indirect, TDS is not Deducted, So No need to deduct only fully interest is sausfied
                             If Not (Val(rsMain.Rows(intCount).Item("RenewWithInterest") & "") = 1) And isvalid Then 'Indirect Trf for Disccinned FD is allowed only for last fly of Int.. All other non prev renewal / FDDiscontiued cases credit pending interest non cumm FD acc
@@ -154,7 +157,7 @@ Partial Public Class bNewDate
                             If intIntNumber = 0 Then
                                 If objDaily.Accounts.AccountTypeBranch.InterestRatePattern Then deciRate = .FindRate(objDaily.Accounts.AccountTypeBranch.InterestRatePattern, .MaturityDate, dblrenewalPamt, .PeriodMonth, .PeriodDays, False)
                             Else
-                                deciRate = .FindRate(intIntNumber, .MaturityDate, Amount, .PeriodMonth, .PeriodDays, False)
+                                deciRate = .FindRate(intIntNumber, .MaturityDate, dblrenewalPamt, .PeriodMonth, .PeriodDays, False)
                             End If
 
                             ' A zero rate keeps the old rate. A higher rate is capped at the old
@@ -383,6 +386,7 @@ Partial Public Class bNewDate
         Exit Function
 
 ErrHandler:
+        CashierClos2Open = False
         'UPGRADE_NOTE: Object rsMain may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
         rsMain = Nothing
         Exit Function
