@@ -942,14 +942,10 @@ Public Class dUsers
 
             rsHolidayList = OpenDataTable(strTempDate, TableName)
 
-            Try
-                strTempDate = "select " & GetIsNullForSQL() & "(UserDisabPeriod,0) From Bankparameters "
-                Dim objPeriod As Object = ExecuteScalar(strTempDate)
-                If IsNothing(objPeriod) OrElse IsDBNull(objPeriod) Then Throw New Exception("No UserDisabPeriod in BankParameters")
-                AllowedInActivePeriod = objPeriod
-            Catch ex As Exception
-                Throw
-            End Try
+            strTempDate = "select " & GetIsNullForSQL() & "(UserDisabPeriod,0) From Bankparameters "
+            Dim objPeriod As Object = ExecuteScalar(strTempDate)
+            If IsNothing(objPeriod) OrElse IsDBNull(objPeriod) Then Throw New Exception("No UserDisabPeriod in BankParameters")
+            AllowedInActivePeriod = objPeriod
             Do
                 dtTempDate = DateAdd(DateInterval.Day, -(i + 1), pFromDate)
                 rowsHoliday = rsHolidayList.Select("holidaydate ='" & dtTempDate.ToString("dd/MMM/yyyy", usCulture) & "'")
