@@ -584,10 +584,6 @@ Next_n1:
 
                                     Schdl = Val(txtCrSchdl)
                                 End If
-                                ' These are also set before the loop, so the account leg above
-                                ' carries the given RemBranchCode and AdviceNo as well.
-                                RemBranchCode = RemBranch
-                                AdviceNo = AdNo
                                 DailyTransaction()
                                 Exit For
                             End If
