@@ -568,7 +568,7 @@ Cont:
                         .AcType = gAccountType(Acno)
                         .BranchCode = BranchCode
                         .TrnDate = WorkingDate
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate
@@ -611,7 +611,7 @@ Cont:
                         .AcType = gAccountType(Acno)
                         .BranchCode = BranchCode
                         .TrnDate = WorkingDate
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate

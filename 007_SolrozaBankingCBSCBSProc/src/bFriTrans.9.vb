@@ -325,7 +325,7 @@ NextRecord:
                         .TrnDate = WorkingDate
                         ' A DBNull or unset ValueDate falls back to the transaction date. The same rule
                         ' repeats for every leg.
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate
@@ -357,7 +357,7 @@ NextRecord:
                         .AcType = CShort(Me(.AcNo))
                         .Particulars = "Transfer Foreign Currency Balance To local Currency :" & mNostroAccount
                         .TrnDate = WorkingDate
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate
@@ -385,7 +385,7 @@ NextRecord:
                         .AcType = CShort(Me(.AcNo))
                         .Particulars = "Transfer Foreign Currency Balance To local Currency :" & mdr("NostroGLAcno")
                         .TrnDate = WorkingDate
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate
@@ -407,7 +407,7 @@ NextRecord:
                         .AcType = CShort(Me(.AcNo))
                         .Particulars = "Transfer Foreign Currency Balance To local Currency :" & mdr("Acno")
                         .TrnDate = WorkingDate
-                        If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then
+                        If IsDBNull(ValueDate) Then
                             .ValueDate = .TrnDate
                         Else
                             .ValueDate = ValueDate

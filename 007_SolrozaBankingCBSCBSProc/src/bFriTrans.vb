@@ -73,7 +73,7 @@ Partial Public Class bFriTrans
     Dim Amount As Decimal, FriTransTable As Boolean
     Dim Particulars As String, optFriTrans As String, Schdl As Integer, RemBranchCode As Integer
     Dim LedgerNumber As Short, FritransBatch As Integer, AdviceNo As Integer
-    Dim ScrollId As Integer, ValueDate As Object
+    Dim ScrollId As Integer, ValueDate As Object = DBNull.Value
     Dim BCRemarks As String, Favouring As String, FriTrnID As Short
     Dim mVarDailyAuto As Integer
     Dim RemiterName As String
@@ -209,7 +209,7 @@ Partial Public Class bFriTrans
                 .AcType = Me(Acno)
                 .BranchCode = BranchCode
                 .TrnDate = WorkingDate
-                If IsDBNull(ValueDate) OrElse ValueDate Is Nothing Then    'Maturity Date
+                If IsDBNull(ValueDate) Then    'Maturity Date
                     .ValueDate = .TrnDate
                 Else
                     .ValueDate = ValueDate
