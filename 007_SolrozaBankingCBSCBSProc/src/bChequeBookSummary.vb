@@ -238,7 +238,6 @@ Public Class bChequeBookSummary
         'Function either inserts a new record or updates a existing record
 
         Dim lClsChequeBkSummary As CBSData.dChequeBookSummary
-        Dim lblnRecordExists As Boolean
         Dim lrowNew As DataRow
 
         Try
@@ -256,7 +255,6 @@ Public Class bChequeBookSummary
                 'We also need the layout of the table, without keeping any of its existing rows
                 'or changing the properties
                 rsMain = lClsChequeBkSummary.GetRecord(0, "")
-                lblnRecordExists = rsMain.Rows.Count > 0
                 rsMain.Clear()
 
                 'Create a new record
