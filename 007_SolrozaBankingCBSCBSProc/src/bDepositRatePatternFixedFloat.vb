@@ -106,8 +106,6 @@ Public Class bDepositRatePatternFixedFloat : Inherits BusinessCommon
                     RateOfInterest = GetDecimalValue(GetDoubleValue(rsRingProcedures.Rows(intcount).Item("Rate9")))
                 ElseIf GetDoubleValue(rsRingProcedures.Rows(intcount).Item("upto10")) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsRingProcedures.Rows(intcount).Item("upto10")), rsRingProcedures.Rows(intcount).Item("firstinstdate")) = dtWorkingDate Then
                     RateOfInterest = GetDecimalValue(GetDoubleValue(rsRingProcedures.Rows(intcount).Item("Rate10")))
-                ElseIf GetDoubleValue(rsRingProcedures.Rows(intcount).Item("upto10")) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsRingProcedures.Rows(intcount).Item("upto10")), rsRingProcedures.Rows(intcount).Item("firstinstdate")) = dtWorkingDate Then
-                    RateOfInterest = GetDecimalValue(GetDoubleValue(rsRingProcedures.Rows(intcount).Item("Rate10")))
                 End If
                 If objAccounts.GetInterestDetailsRecord(2, i, lAcno, Nothing) Then
                     If objAccounts.IsValidAccount Then

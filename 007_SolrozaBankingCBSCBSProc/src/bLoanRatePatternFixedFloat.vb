@@ -85,8 +85,6 @@ Public Class bLoanRatePatternFixedFloat : Inherits BusinessCommon
                     rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate9))
                 ElseIf GetDoubleValue(rsChangeList.Rows(m)!upto10) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsChangeList.Rows(m)!upto10), CDate(rsChangeList.Rows(m)!firstinstdate)) = dtWorkingDate Then
                     rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate10))
-                ElseIf GetDoubleValue(rsChangeList.Rows(m)!upto10) > 0 AndAlso DateAdd(DateInterval.Month, GetDoubleValue(rsChangeList.Rows(m)!upto10), CDate(rsChangeList.Rows(m)!firstinstdate)) = dtWorkingDate Then
-                    rate = GetDecimalValue(GetDoubleValue(rsChangeList.Rows(m)!Rate10))
                 End If
                 ' Rows whose interest details or account fail to load are skipped without any
                 ' entry being logged.
