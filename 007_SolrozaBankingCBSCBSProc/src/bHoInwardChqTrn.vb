@@ -336,19 +336,9 @@ Public Class bHoInwardChqTrn
                 rsMain.Rows(0).Delete()
                 blnSuccess = objInwChkTrn.InsertUpdateRecord(rsMain)
                 If blnSuccess AndAlso BranchCode > 0 AndAlso objBchkBookSum.GetRecord(BranchCode) Then
-                    Select Case Pages
-                        Case CSTPAGE10
-                            objBchkBookSum.Pages10 = objBchkBookSum.Pages10 - NoofBooks
-                        Case CSTPAGE20
-                            objBchkBookSum.Pages20 = objBchkBookSum.Pages20 - NoofBooks
-                        Case CSTPAGE25
-                            objBchkBookSum.Pages25 = objBchkBookSum.Pages25 - NoofBooks
-                        Case CSTPAGE50
-                            objBchkBookSum.Pages50 = objBchkBookSum.Pages50 - NoofBooks
-                        Case CSTPAGE100
-                            objBchkBookSum.Pages100 = objBchkBookSum.Pages100 - NoofBooks
-                    End Select
-                    blnSuccess = objBchkBookSum.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                    ' UpdateSummarisedPosition reads the row again and takes the books off its page count;
+                    ' the test above keeps a branch without a summary row a success, as before.
+                    blnSuccess = objBchkBookSum.UpdateSummarisedPosition(BranchCode, Pages, -NoofBooks)
                 End If
             ElseIf intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then
                 'this is to issue the cheque Book to branch
