@@ -213,7 +213,10 @@ Public Class bMBUserMaster
         Dim objFunctions As New General.clsFunctions
         Try
             dr = rsMain.Rows(0)
-            If dr.RowState <> DataRowState.Added AndAlso IsDBNull(dr("Pin")) = False AndAlso (Pin = "" OrElse dr("Pin") <> objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)) Then IsPinChanged = True
+            ' The PIN is stored encrypted, so it is encrypted once for the comparison and the save.
+            Dim strEncPin As String = ""
+            If Pin <> "" Then strEncPin = objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)
+            If dr.RowState <> DataRowState.Added AndAlso IsDBNull(dr("Pin")) = False AndAlso (Pin = "" OrElse dr("Pin") <> strEncPin) Then IsPinChanged = True
             Dim IsPinStamped As Boolean = Pin <> "" AndAlso (IsPinChanged OrElse IsDBNull(dr("Pin")))
 
             dr("CustID") = IIf(CustID = 0, DBNull.Value, CustID)
@@ -241,7 +244,7 @@ Public Class bMBUserMaster
             If IsDBNull(Pin) OrElse Pin = "" Then
                 dr("Pin") = DBNull.Value
             Else
-                dr("Pin") = objFunctions.Encrypt3Des(Pin, General.clsFunctions.eSoftware.swMobileBanking)
+                dr("Pin") = strEncPin
             End If
 
             dr("GroupTrfAllow") = IIf(GroupTrfAllow = 0, DBNull.Value, GroupTrfAllow)
