@@ -305,7 +305,7 @@ continue_at_noMaturityDate:
                             Call PostForCummPartyApply(vlngPostAcNo, vCurDBP, objAcData.BranchCode, 1)
                             Call PostForCummPaidApply(vlngPostAcNo, vCurDBP, objAcData.BranchCode, 3, 3, vCurDISTax)
                             Call AddRecToTDSMaster(vCurDBP, vCurDBP, vCurDISTax)
-                            objAcData.GetRecord(pAcNo, , 0)
+                            If objAcData.AcNo <> pAcNo Then objAcData.GetRecord(pAcNo, , 0)
                         End If
                     End If
                     ' The projection record is written only when this deposit's own provision

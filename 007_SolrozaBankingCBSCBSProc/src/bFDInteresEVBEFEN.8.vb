@@ -459,7 +459,7 @@ Partial Public Class bFDInteresEVBEFEN
                                         AddRecToTDSMaster(TDS, TDS, vRatTDS)
 
                                     End If
-                                    objAccMaster.GetRecord(pAcNo, Nothing, 0, 0, True, True)
+                                    If objAccMaster.AcNo <> pAcNo Then objAccMaster.GetRecord(pAcNo, Nothing, 0, 0, True, True)
 
                                 End If
                             End If 'End of True for Cumm or nonc distribution

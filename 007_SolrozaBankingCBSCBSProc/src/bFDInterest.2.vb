@@ -435,7 +435,7 @@ Partial Public Class bFDInterest
                             End If
 
                             If vCurIntProv <> 0 Then
-                                Call clsAccount.GetRecord(pAcNo)
+                                If clsAccount.AcNo <> pAcNo Then clsAccount.GetRecord(pAcNo)
                                 gAText = ""
                                 mvarRecordCntr = mvarRecordCntr + 1
                                 mvarRecordCntr = VB6.Format(mvarRecordCntr, "###")

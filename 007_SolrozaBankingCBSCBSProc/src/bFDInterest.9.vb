@@ -406,7 +406,7 @@ Partial Public Class bFDInterest
                                         AddRecToTDSMaster(ProvInt, ProvInt, dblTaxRate)
                                     End If
 
-                                    objAccount.GetRecord(pAcNo, Nothing, 0, 0, True, True)
+                                    If objAccount.AcNo <> pAcNo Then objAccount.GetRecord(pAcNo, Nothing, 0, 0, True, True)
                                 End If
 
                             End If

@@ -362,9 +362,7 @@ Partial Public Class bFDInterest_Old
 
                                         AddRecToTDSMaster(vnCalcTDS, vnCalcTDS, pdblflaterate)
                                     End If
-                                    If Not IsDBNull(objDeposit.TDSFromAcNo) AndAlso objDeposit.TDSFromAcNo <> 0 Then
-                                        mo.GetRecord(pAcNo)
-                                    End If
+                                    If mo.AcNo <> pAcNo Then mo.GetRecord(pAcNo)
                                 End If
                             End If
                             ' This tests the running total, so once any provision has been seen,
