@@ -1246,21 +1246,19 @@ Public Class bIntCalc
                 ' The same transaction object is reused for the contra leg. Amount, date, ledger,
                 ' voucher, operator and authorisation values carry over from the first leg; only
                 ' the fields set here change.
-                If bAc.GetRecord(mLateIntAcNo) Then
-                    .AcNo = mLateIntAcNo
-                    .AcType = gAccountType(mLateIntAcNo)
-                    .CrDr = mCrdr
-                    .TrnType = mTrnType1
-                    .BranchCode = mBranchCode
-                    .Particulars = "Late Interest For A/c " & pAcno
-                    .AuthorisationNode = mTerminalId
-                    .EntryTime = Now
-                    .AuthorisationTime = Now
-                    .EntryNode = mTerminalId
-                    .SystemGenerated = 1
-                    .TrnProcessType = TransProcessEnum.TODLateInt
-                    .InsertUpdateRecord(DataUpdateEnum.Insert)
-                End If
+                .AcNo = mLateIntAcNo
+                .AcType = gAccountType(mLateIntAcNo)
+                .CrDr = mCrdr
+                .TrnType = mTrnType1
+                .BranchCode = mBranchCode
+                .Particulars = "Late Interest For A/c " & pAcno
+                .AuthorisationNode = mTerminalId
+                .EntryTime = Now
+                .AuthorisationTime = Now
+                .EntryNode = mTerminalId
+                .SystemGenerated = 1
+                .TrnProcessType = TransProcessEnum.TODLateInt
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
             If gBaseType(pAcno) = 5 Then
                 mLoanDetails = New bLoanDetails
