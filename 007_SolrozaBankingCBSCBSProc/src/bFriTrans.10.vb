@@ -73,6 +73,8 @@ Partial Public Class bFriTrans
             With rsMain
                 Dim objLntranDetails As Solroza.Banking.CBS.CBSData.dLoanDetails
                 Dim mStrSQL As String
+                ' The head office account is looked up once; a row is posted only when it exists.
+                Dim blnHOFound As Boolean = objDaily.Accounts.GetRecord(CodeHO, Nothing, 0, 0, True, True)
                 For Each r As DataRow In .Rows
                     ' These are reset for every row so values left by the previous row's postings
                     ' are not carried into this one.
@@ -85,7 +87,7 @@ Partial Public Class bFriTrans
 
                     ' A row whose branch account or head office account is not found is skipped
                     ' entirely, with no posting on either side.
-                    If objDaily.Accounts.GetRecord(CodeHO, Nothing, 0, 0, True, True) AndAlso objDaily.Accounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
+                    If blnHOFound AndAlso objDaily.Accounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
 
                         Me.Particulars = "Transfer to HO"
                         Me.LedgerNumber = objDaily.Accounts.Ledger

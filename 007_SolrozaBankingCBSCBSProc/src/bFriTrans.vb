@@ -540,6 +540,8 @@ Next_n1:
 
             With rsMain
 
+                ' The head office account is looked up once; a row is posted only when it exists.
+                Dim blnHOFound As Boolean = objDaily.Accounts.GetRecord(CodeHO)
                 For Each Rs In rsMain.Rows
                     FritransBatch = 0
                     ScrollId = 0
@@ -548,9 +550,8 @@ Next_n1:
                     ' Taken before the account lookup and reused unchanged for the head-office
                     ' leg.
                     Amount = Math.Abs(Rs.Item("total"))
-                    ' The head-office account is checked first, so a row whose head-office
-                    ' account is missing posts neither leg.
-                    If objDaily.Accounts.GetRecord(CodeHO) AndAlso objDaily.Accounts.GetRecord(Acno) = True Then
+                    ' A row is skipped when the head-office account is missing, so neither leg posts.
+                    If blnHOFound AndAlso objDaily.Accounts.GetRecord(Acno) = True Then
                         For Nn1 = 1 To Rec19
                             If Rs.Item("Acno") = acnos(Nn1) Then
                                 Particulars = "Transfer to HO"
