@@ -154,11 +154,11 @@ Partial Public Class bDailyTransactions
                 If rsDetTD.Rows.Count <> 0 Then
                     Dim vCAAuto
                     For FTDCtr = 0 To rsDetTD.Rows.Count - 1
-                        vCAAuto = Split(rsDetTD.Rows(FTDCtr)("Auto").ToString, "^")
+                        vCAAuto = rsDetTD.Rows(FTDCtr)("Auto").ToString
                         ' The entry the caller is deleting is skipped; only its batch partners get
                         ' a delete request.
-                        If Val(vCAAuto(0)) <> pMainAutoNo Then
-                            If GetRecord(pBranchId, pTrnDate, Val(vCAAuto(0)), Nothing, Nothing) = True Then 'Get CA to delete that too (Previous CA of same batch)
+                        If Val(vCAAuto) <> pMainAutoNo Then
+                            If GetRecord(pBranchId, pTrnDate, Val(vCAAuto), Nothing, Nothing) = True Then 'Get CA to delete that too (Previous CA of same batch)
                                 TrnProcessType = EnumClass.TransProcessEnum.AcceptDeleteRequest
                                 CorrectionOperator = pDelOpr
                                 Status = 1
@@ -176,7 +176,7 @@ Partial Public Class bDailyTransactions
                         Status = 1
                         Authorised = 1
                         DeleteFlag = 1
-                        Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0221"), vCAAuto(0))
+                        Particulars = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0221"), vCAAuto)
                         TrnProcessType = EnumClass.TransProcessEnum.AcceptDeleteRequest
                         ReverseTDRDFull_PartPaymentWhenDelete = InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                     Next
