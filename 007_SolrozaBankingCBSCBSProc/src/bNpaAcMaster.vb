@@ -326,12 +326,12 @@ Public Class bNpaAcMaster
         Dim d As dNpaAcMaster
         Try
             d = New dNpaAcMaster
-            ' When no table is loaded yet, GetRecord is called with NPACode as its key to get a
-            ' table from the data layer, and then a new row is appended. After GetRecord, rsMain
-            ' is never Nothing at this point, but FillRs still writes row 0 rather than the
-            ' appended row.
-            If rsMain Is Nothing Then
-                GetRecord(NPACode)
+            ' When no table is loaded yet, the data layer is asked with NPACode as its key for a
+            ' table, only its structure is kept, and then a new row is appended. The same row is
+            ' appended when GetRecord found no row (as MarkNPA calls it with AutoNo 0 before an
+            ' insert). That row is row 0, so FillRs writes the appended row.
+            If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then
+                If rsMain Is Nothing Then rsMain = d.GetRecord(NPACode, Nothing).Clone()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
