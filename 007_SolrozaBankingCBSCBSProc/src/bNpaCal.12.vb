@@ -932,7 +932,7 @@ Partial Public Class bNpaCal
                                                 datNPADate = datDocRenewDate.AddDays(lngStartRangeInstallment)
                                             End If
                                         Else
-                                            If datDueDate.AddDays(lngStInstal) < datNPADate OrElse datNPADate = #12:00:00 AM# Then
+                                            If dtPrincipleStartDate.AddDays(lngStInstal) < datNPADate OrElse datNPADate = #12:00:00 AM# Then
                                                 datNPADate = dtPrincipleStartDate.AddDays(lngStInstal)
                                             End If
                                         End If
