@@ -421,7 +421,7 @@ Partial Public Class bNpaCal
             ldblNPAMasterAsGLNo = objAccountType.GLAccountNumber
             ldblNPAAcno = dblNPaAcno
             'Credit Change for master NPA Ac No with party balance
-            If ldblNPAAcno > 0 And ldblNPAMasterAsGLNo > 0 And pPrinProvAmt > 0 Then
+            If ldblNPAAcno > 0 And ldblNPAMasterAsGLNo > 0 And pdecPartyBalance > 0 Then
                 lobjdaccounts = New bDailyTransactions
                 With lobjdaccounts
                     .AcNo = ldblNPAAcno
