@@ -220,12 +220,13 @@ Partial Public Class bNpaCal
                             .CrDr = TransactionNatureEnum.Debit
                             .AcType = Me.gAccountType(.AcNo)
                             .TrnProcessType = TransProcessEnum.DayEndProcess
-                            Call .InsertUpdateRecord(DataUpdateEnum.Customize)
+                            If .InsertUpdateRecord(DataUpdateEnum.Customize) Then
+                                Call clsAccountMaster.SetInt7ToNull(pAcno)
+                            End If
                         End If
                     End With
-                    ' Int7 is cleared only when both GL accounts are set. An account whose
-                    ' type lacks them keeps its accrued amount for a later run.
-                    Call clsAccountMaster.SetInt7ToNull(pAcno)
+                    ' Int7 is cleared only when both GL accounts are set and both legs post.
+                    ' Otherwise the account keeps its accrued amount for a later run.
                 End If
             End If
             Return True
@@ -326,6 +327,9 @@ Partial Public Class bNpaCal
                         .BranchCode = gBranchCode(dblAcNo)
                         .TrnDate = pWorkingDate
                         .CrDr = TransactionNatureEnum.Debit
+                        If IsvoucherReversed = 1 Then
+                            .CrDr = TransactionNatureEnum.Credit
+                        End If
                         .TrnType = TransactionTypeEnum.CLEARING
                         .Amount = dblGuaranteeAmount
                         .AcType = Me.gAccountType(.AcNo)
@@ -353,7 +357,7 @@ Partial Public Class bNpaCal
                             ' account, side and type change.
                             .AcNo = dblGLAcNo
                             .CrDr = TransactionNatureEnum.Credit
-                            ' When IsReversed is 1, both legs are debits.
+                            ' When IsReversed is 1, the sides of both legs are swapped.
                             If IsvoucherReversed = 1 Then
                                 .CrDr = TransactionNatureEnum.Debit
                             End If
@@ -371,6 +375,8 @@ Partial Public Class bNpaCal
                             End If
                         End If
                     End With
+                    clsDaily.Dispose()
+                    clsDaily = Nothing
                 End If
             Next
             Return True
