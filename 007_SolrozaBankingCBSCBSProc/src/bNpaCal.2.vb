@@ -42,7 +42,7 @@ Partial Public Class bNpaCal : Inherits BusinessCommon
                 FileNo = FreeFile()
                 ' One log per day in the application folder, opened for append, so runs on the
                 ' same day add to the same file.
-                FileOpen(FileNo, My.Application.Info.DirectoryPath & "\NPACAL" & Format(Now, "DDMMYY") & ".Log", OpenMode.Append)
+                FileOpen(FileNo, My.Application.Info.DirectoryPath & "\NPACAL" & Format(Now, "ddMMyy") & ".Log", OpenMode.Append)
                 PrintLine(FileNo, Replace(Space(80), " ", "#"))
                 PrintLine(FileNo, prtDataProcess.gBankName)
                 PrintLine(FileNo, "Npa Calculation ")
@@ -399,7 +399,7 @@ Lp2:
                     ' Rows must come grouped by branch code. A branch's totals are logged and its
                     ' account types updated only when the next row's branch differs or the end of
                     ' the table is reached.
-                    If prctr = rsMain.Rows.Count - 1 Then
+                    If prctr = rsMain.Rows.Count Then
                         prctr = prctr - 1
                         PrintLine(FileNo, " Npa Interest Provision Cr ", NpaInterestProvisionCr)
                         PrintLine(FileNo, " Npa Interest Provision Dr ", NpaInterestProvisionDr)
@@ -431,6 +431,7 @@ Lp2:
                         prctr = prctr + 1
 
                     End If
+                    prctr = prctr - 1
 
                 Next
 
@@ -445,6 +446,7 @@ Lp2:
             ' so callers never get False for an exception.
             Throw LANVOVEXError(ex, "nptCalculation", g_modName)
         Finally
+            If FileNo <> 0 Then FileClose(FileNo)
 
             ' References are dropped here whether the run finished, stopped or failed.
             oldNPADueDate = Nothing
