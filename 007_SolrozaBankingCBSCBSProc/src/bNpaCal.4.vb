@@ -49,7 +49,7 @@ Partial Public Class bNpaCal
             FreeFileNo = FreeFile()
             ' The file is opened in append mode, so runs that produce the same file name add to it
             ' rather than overwrite it.
-            FileOpen(FreeFileNo, My.Application.Info.DirectoryPath & "\" & "NPACAL" & Format(Now, "DDMMYY") & ".Log", OpenMode.Append)
+            FileOpen(FreeFileNo, My.Application.Info.DirectoryPath & "\" & "NPACAL" & Format(Now, "ddMMyy") & ".Log", OpenMode.Append)
             PrintLine(FreeFileNo, Replace(Space(80), " ", "#"))
             PrintLine(FreeFileNo, prtDataProcess.gBankName)
             PrintLine(FreeFileNo, "Npa Calculation ")
@@ -125,7 +125,7 @@ Partial Public Class bNpaCal
                                         Else
                                             Exit For
                                         End If
-                                        If NpaDate > IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("DocRenDate"), (rsMain.Rows(RowNo).Item("DocRenDate"))) Then NpaDate = IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("DocRenDate"), (rsMain.Rows(RowNo).Item("DocRenDate")))
+                                        If NpaDate > IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("OpeningDate"), (rsMain.Rows(RowNo).Item("DocRenDate"))) Then NpaDate = IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("OpeningDate"), (rsMain.Rows(RowNo).Item("DocRenDate")))
                                         dblAPRate = objNPAParameter.AmtProRateAdvance
                                         dblIPRate = objNPAParameter.IntProRateAdvance
                                         Exit For
@@ -145,7 +145,7 @@ Partial Public Class bNpaCal
                                         Else
                                             Exit For
                                         End If
-                                        If NpaDate > IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("DocRenDate"), (rsMain.Rows(RowNo).Item("DocRenDate"))) Then NpaDate = IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("DocRenDate"), (rsMain.Rows(RowNo).Item("DocRenDate")))
+                                        If NpaDate > IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("OpeningDate"), (rsMain.Rows(RowNo).Item("DocRenDate"))) Then NpaDate = IIf(IsDBNull(rsMain.Rows(RowNo).Item("DocRenDate")), rsMain.Rows(RowNo).Item("OpeningDate"), (rsMain.Rows(RowNo).Item("DocRenDate")))
                                         dblAPRate = objNPAParameter.AmtProRateLoan
                                         dblIPRate = objNPAParameter.IntProRateLoan
                                         Exit For
@@ -297,8 +297,8 @@ Partial Public Class bNpaCal
                                         Exit For
                                     End If
                                     If NpaDate > intDate Then NpaDate = CDate(intDate)
-                                    dblAPRate = objNPAParameter.AmtProRateAdvance
-                                    dblIPRate = objNPAParameter.IntProRateAdvance
+                                    dblAPRate = objNPAParameter.AmtProRateLoan
+                                    dblIPRate = objNPAParameter.IntProRateLoan
                                     Exit For
                                 End If
                             End If
@@ -392,6 +392,7 @@ ExitSub:
             ' Every failure is rethrown wrapped, so a caller never gets False for an exception.
             Throw LANVOVEXError(ex, "nptCalculation", g_modName)
         Finally
+            If FreeFileNo > 0 Then FileClose(FreeFileNo)
             intDate = Nothing
             nPaDate = Nothing
             objIntM = Nothing
