@@ -113,6 +113,7 @@ Partial Public Class bNpaCal
             Throw LANVOVEXError(ex, "UpdateNpaRevers", g_modName)
         Finally
             ' Clearing the references releases them for collection. Nothing is disposed here.
+            If fn > 0 Then FileClose(fn)
             If bNpaProv IsNot Nothing Then bNpaProv = Nothing
             If dNpa IsNot Nothing Then dNpa = Nothing
             If lNpa IsNot Nothing Then lNpa = Nothing
@@ -136,7 +137,7 @@ Partial Public Class bNpaCal
                 rsPending = da.CheckNpaAcRecovery()
                 For Each Dtr In rsPending.Rows
                     ' The batch stops at the first account whose calculation returns False.
-                    If Not npaCalculation(WorkingDate, 0, drMain("Acno"), drMain("Acno"), False, False, mUserId) Then Exit Function
+                    If Not npaCalculation(WorkingDate, 0, Dtr("Acno"), Dtr("Acno"), False, False, mUserId) Then Exit Function
                 Next
             Else
                 If Not npaCalculation(WorkingDate, 0, drMain("Acno"), Acno, False, False, mUserId) Then Exit Function
@@ -267,7 +268,7 @@ Partial Public Class bNpaCal
             End If
             'Interest Reversal if Shown In Bal But Not In Ledger
             'Update in bInterestMaster
-            Call interestReversCheck(BrCode, mUserId)
+            Call interestReversCheck(BrCode, mUserId, Acno)
             '=====================================================
             InterestReceiveCheck = True
         Catch ex As Exception
