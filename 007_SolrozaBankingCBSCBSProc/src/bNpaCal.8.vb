@@ -31,6 +31,7 @@ Partial Public Class bNpaCal
         Dim dblTotPrinPending, dblClearBal, dblProTotInt, dblIntPending As Double
         Dim intPrinProvReqd As Integer
         Dim intPrinProvOn As Short
+        Dim intPrinProvOnSel As Short
         Dim dblUnSecProvRate As Double
         Dim intMarkAccNPA As Integer
         Dim intDrInt As Integer
@@ -138,7 +139,7 @@ Partial Public Class bNpaCal
             ' These reason flags are not local to this method, so they are cleared here; otherwise
             ' a breach found for an earlier account would be recorded against this one.
             blnDocRenewalDate = False : blnLmtRenewalDate = False : blnOverDueInstallment = False
-            blnOverDueInterest = False : blnExcessDP = False : blnStockRenDate = False
+            blnOverDueInterest = False : blnExcessDP = False : blnStockRenDate = False : blnDueInterestChgRec = False
             blnVal = False
 
             'NPA CODES
@@ -209,6 +210,7 @@ Partial Public Class bNpaCal
                             intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
                             intNPACode = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("Code")), 0, dtNPA.Rows(intRowLoop).Item("Code"))
                             blnDocRenewalDate = True
+                            intPrinProvOnSel = intPrinProvOn
                             dblTotPrinDisbursed = dblTotPrinPending
                             dblIntPendingTotPrinUnSec = dblUnSecProvRate ''dblUnSecProvRate changes only in unsecured table
                             dblProvIntAmt = dblProTotInt
@@ -278,6 +280,7 @@ Partial Public Class bNpaCal
                         ' never fall.
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnLmtRenewalDate = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = intPrinProvOn
                             ' The principal rate, mark flag, indicator and code move to this row
                             ' when its principal rate is not lower than the current one.
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
@@ -390,6 +393,7 @@ Partial Public Class bNpaCal
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True Then blnOverDueInstallment = True
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnOverDueInstallment = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = intPrinProvOn
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
                                 intMarkAccNPA = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA")), 0, dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA"))
                                 intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
@@ -478,6 +482,7 @@ Partial Public Class bNpaCal
 
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnOverDueInterest = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = intPrinProvOn
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
                                 intMarkAccNPA = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA")), 0, dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA"))
                                 intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
@@ -561,6 +566,7 @@ Partial Public Class bNpaCal
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True Then blnExcessDP = True
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnExcessDP = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = intPrinProvOn
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
                                 intMarkAccNPA = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA")), 0, dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA"))
                                 intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
@@ -643,6 +649,7 @@ Partial Public Class bNpaCal
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True Then blnStockRenDate = True
                         If intDays >= lngStartRangeInt And intDays <= lngEndRangeInt And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnStockRenDate = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = intPrinProvOn
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
                                 intMarkAccNPA = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA")), 0, dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA"))
                                 intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
@@ -695,10 +702,10 @@ Partial Public Class bNpaCal
                         intPrinProvReqd = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("PrinProvReqd")), 0, dtNPA.Rows(intRowLoop).Item("PrinProvReqd"))
 
                         intDays = 0
-                        If intBaseType = 4 And objNPAReason.AdvApply = 1 Then
+                        If intBaseType = 4 And objNPAReason.AdvApply = 1 And lastCrDate <> Nothing Then
                             intDays = DateDiff("d", lastCrDate, dtWorkingDate)
                             blnVal = True
-                        ElseIf intBaseType = 5 And objNPAReason.LoanApply = 1 Then
+                        ElseIf intBaseType = 5 And objNPAReason.LoanApply = 1 And lastCrDate <> Nothing Then
                             intDays = DateDiff("d", lastCrDate, dtWorkingDate)
                             blnVal = True
                             blnVal = True
@@ -719,6 +726,7 @@ Partial Public Class bNpaCal
                         End If
                         If intDays >= lngStartRangeReceivable And intDays <= lngEndRangeReceivable And blnVal = True And dtNPA.Rows(intRowLoop).Item("Code") > intNPACode Then
                             blnDueInterestChgRec = True
+                            If dblTotPrinPending >= dblTotPrinDisbursed Or dblProTotInt >= dblProvIntAmt Then intPrinProvOnSel = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("PrinProvOn")), 0, dtNPA.Rows(intRowLoop).Item("PrinProvOn"))
                             If dblTotPrinPending >= dblTotPrinDisbursed Then
                                 intMarkAccNPA = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA")), 0, dtNPA.Rows(intRowLoop).Item("MarkAcAsNPA"))
                                 intDrInt = IIf(IsDBNull(dtNPA.Rows(intRowLoop).Item("DrIntIndicator")), 0, dtNPA.Rows(intRowLoop).Item("DrIntIndicator"))
@@ -810,7 +818,7 @@ Partial Public Class bNpaCal
 
                 ' With PrinProvOn set to 1, the balance is split into a part covered by security
                 ' and a part above it, and each part gets its own rate.
-                If intPrinProvOn = 1 Then
+                If intPrinProvOnSel = 1 Then
 
                     dblSecAdjustment = objNPAPara.GetTotalSecurityAmount(pAcno, pWorkingDate)
                     ' The split only happens for a debit balance larger than the security.
