@@ -169,9 +169,9 @@ Partial Public Class bNpaCal
                 lngStartRangeRec = IIf(IsDBNull(dtReasonList.Rows(0)("startRangeReceivable")) = True, 0, dtReasonList.Rows(0)("startRangeReceivable"))
             End If
 
-            IIf(lngStartRangeInst = 0, lngStartRangeInst = 1, lngStartRangeInst = lngStartRangeInst)
-            IIf(lngStartRangeInt = 0, lngStartRangeInt = 1, lngStartRangeInt = lngStartRangeInt)
-            IIf(lngStartRangeRec = 0, lngStartRangeRec = 1, lngStartRangeRec = lngStartRangeRec)
+            lngStartRangeInst = IIf(lngStartRangeInst = 0, 1, lngStartRangeInst)
+            lngStartRangeInt = IIf(lngStartRangeInt = 0, 1, lngStartRangeInt)
+            lngStartRangeRec = IIf(lngStartRangeRec = 0, 1, lngStartRangeRec)
 
             Dim dblIntInd7 As Double
             Dim dblClearBal As Double
@@ -372,12 +372,12 @@ Partial Public Class bNpaCal
                                 intMarkAsNPA = IIf(IsDBNull(dtReasonList.Rows(i).Item("MarkAcAsNPA")) = True, 0, dtReasonList.Rows(i)("MarkAcAsNPA"))
                                 PrevIntIndicator = IIf(IsDBNull(dtReasonList.Rows(i).Item("DrIntIndicator")) = True, 0, dtReasonList.Rows(i)("DrIntIndicator"))
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(intStartRangeInst) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(intStartRangeInst) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
-                                    ' NextPeriod starts as Nothing (Date.MinValue), and for loan
-                                    ' accounts the test treats that as unset. After that it keeps
+                                    ' NextPeriod starts as Nothing (Date.MinValue), and both tests
+                                    ' treat that as unset. After that it keeps
                                     ' the earliest date found: the reason date plus the first
                                     ' row's start range in days.
                                     If dteReasonDate.AddDays(lngStartRangeInst) < NextPeriod OrElse NextPeriod = Nothing Then
@@ -523,7 +523,7 @@ Partial Public Class bNpaCal
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
@@ -729,7 +729,7 @@ Partial Public Class bNpaCal
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
@@ -892,7 +892,7 @@ Partial Public Class bNpaCal
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
@@ -1022,7 +1022,7 @@ AA:
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
@@ -1148,7 +1148,7 @@ AA:
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
+                                    If dteReasonDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
                                         NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
@@ -1255,7 +1255,7 @@ AA:
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dtLastReceivableRecDate.AddMonths(intStartRangeInst) < NextPeriod Then
+                                    If dtLastReceivableRecDate.AddMonths(intStartRangeInst) < NextPeriod OrElse NextPeriod = Nothing Then
                                         If intStartRangeRec > 1 Then
                                             NextPeriod = dtLastReceivableRecDate.AddMonths(intStartRangeRec - 1)
                                             NextPeriod = NextPeriod.AddDays(1)
@@ -1402,12 +1402,12 @@ AA:
                                 End If
 
                                 If Not blnLoanAccount Then
-                                    If dteReasonDate.AddMonths(Prd) < NextPeriod Then
-                                        NextPeriod = dteReasonDate.AddMonths(intStartRangeInst)
+                                    If dtLastCrTrnDate.AddMonths(Prd) < NextPeriod OrElse NextPeriod = Nothing Then
+                                        NextPeriod = dtLastCrTrnDate.AddMonths(intStartRangeInst)
                                     End If
                                 Else
-                                    If dteReasonDate.AddDays(lngStartRangeInst) < NextPeriod OrElse NextPeriod = Nothing Then
-                                        NextPeriod = dteReasonDate.AddDays(lngStartRangeInst)
+                                    If dtLastCrTrnDate.AddDays(lngStartRangeInst) < NextPeriod OrElse NextPeriod = Nothing Then
+                                        NextPeriod = dtLastCrTrnDate.AddDays(lngStartRangeInst)
                                     End If
                                 End If
                                 Exit For
@@ -1786,7 +1786,7 @@ AA:
                         ' above drawing power: a balance of −120000 against a drawing power of
                         ' 100000 gives 20000. When the balance is within drawing power, the cell
                         ' is left unset.
-                        If pBaseType = 5 Then
+                        If intBaseType = 5 Then
                             dtrow("OverdueAmt") = intNoofOverdueInstalment * IIf(IsDBNull(dtNPAAccount.Rows(0)("InstalmentAmount")) = True, 0, dtNPAAccount.Rows(0)("InstalmentAmount"))
                         Else
                             If Math.Abs(dtNPAAccount.Rows(0)("clearbalance")) > dblDP Then
@@ -2024,6 +2024,13 @@ AA:
                             End If
 
                             'Rate3-- UnSecured Principal
+
+                            For i As Integer = 0 To dtReasonList.Rows.Count - 1
+                                If GetIntegerValue(dtReasonList.Rows(i)("Code")) = NPACode Then
+                                    If GetIntegerValue(dtReasonList.Rows(i)("PrinProvReqd")) <> 0 Then dblProvRate3 = IIf(IsDBNull(dtReasonList.Rows(i)("UnSecAmtProvRate")) = True, 0, dtReasonList.Rows(i)("UnSecAmtProvRate"))
+                                    Exit For
+                                End If
+                            Next
 
                             If (dblUnSecuredAmount * dblProvRate3 / 100) > 0 Then
 
