@@ -143,8 +143,8 @@ Partial Public Class bocc
                 spr = CShort(Me.Supervisor)
             ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.ReceiveOCC Or _
                    Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReauthReceive Then
-                opr = CShort(Me.Operator_Renamed)
-                spr = CShort(Me.Supervisor)
+                opr = CShort(Me.recoperator)
+                spr = CShort(Me.recsupervisor)
             ElseIf Me.OperationType = Enums.EnumClass.EnOCCOperationType.Purchase Or _
                    Me.OperationType = Enums.EnumClass.EnOCCOperationType.enmReauthPurchase Then
                 opr = CShort(Me.purchaseoperator)
