@@ -121,6 +121,7 @@ Inherits BusinessCommon
                 ' Reloads rsMain with the column layout the new row needs. When no row comes back,
                 ' FillProperties is not called, so the values being saved stay in place.
                 GetRecord(0)
+                ErrorStr = ""
                 rwOCCBankMaster = rsMain.NewRow
                 rsMain.Rows.Add(rwOCCBankMaster)
             Else 'Editing existing record
