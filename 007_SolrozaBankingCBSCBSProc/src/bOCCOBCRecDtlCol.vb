@@ -171,9 +171,9 @@ Public Class bOCCOBCRecDtlCol
 
             For Each dr In dt.Rows
                 ' Joining "" turns DBNull into text, so Val gives 0 for a null column. The
-                ' transaction code is always 0, columns 1 and 2 are skipped, the return code comes
+                ' transaction code is always 0, columns 1 and 2 are skipped, the return charges come
                 ' from column 37, and the last two fields are read by column name.
-                res = Add(0, Val(dr.Item(0) & ""), Val(dr.Item(3) & ""), Val(dr.Item(4) & ""), Val(dr.Item(5) & ""), Val(dr.Item(6) & ""), Val(dr.Item(7) & ""), Val(dr.Item(8) & ""), Val(dr.Item(9) & ""), Val(dr.Item(10) & ""), Val(dr.Item(11) & ""), Val(dr.Item(12) & ""), Val(dr.Item(13) & ""), Val(dr.Item(14) & ""), Val(dr.Item(15) & ""), CShort(Val(dr.Item(16) & "")), CInt(Val(dr.Item(37) & "")), Val(dr.Item("glaccount") & ""), Val(dr.Item("ReturnPostage") & ""))
+                res = Add(0, Val(dr.Item(0) & ""), Val(dr.Item(3) & ""), Val(dr.Item(4) & ""), Val(dr.Item(5) & ""), Val(dr.Item(6) & ""), Val(dr.Item(7) & ""), Val(dr.Item(8) & ""), Val(dr.Item(9) & ""), Val(dr.Item(10) & ""), Val(dr.Item(11) & ""), Val(dr.Item(12) & ""), Val(dr.Item(13) & ""), Val(dr.Item(14) & ""), Val(dr.Item(15) & ""), CShort(Val(dr.Item(16) & "")), Val(dr.Item(37) & ""), Val(dr.Item("glaccount") & ""), Val(dr.Item("ReturnPostage") & ""))
             Next
 
             Exit Sub
