@@ -253,7 +253,7 @@ Partial Public Class bOCCOBCReceive
                 ' The posting route depends on ReceiveBy: DD receipts post account entries,
                 ' clearing receipts run advice clearing. Any other value only saves the rows.
                 If ReceiveBy = EnumClass.ReceiveByEnum.DD Then
-                    InsertUpdateRecord = fPostAcEntriesForDDClr(operDate)
+                    If InsertUpdateRecord = True Then InsertUpdateRecord = fPostAcEntriesForDDClr(operDate)
                     If InsertUpdateRecord = True Then
                         InsertUpdateRecord = fMarkOCCOBCRecAuthorised(BranchCode, BatchNo, operDate, False, False, False)
                     End If
