@@ -37,7 +37,7 @@ Partial Public Class bOCCOBCReceive
                 If IsDateNull(AdviceDate) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1205") & vbCrLf
                     lValid = False
-                ElseIf CDate(AdviceDate) > CDate(lWorkingDate) Then
+                ElseIf lRetVal AndAlso CDate(AdviceDate) > CDate(lWorkingDate) Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1206") & vbCrLf
                     lValid = False
                 End If
@@ -133,13 +133,13 @@ Partial Public Class bOCCOBCReceive
                         ' BILL COMMISSION SHOULD NOT BE MORE THAN BILL AMOUNT
                         If .Commission > .OCCAmount Then
                             lValid = False
-                            ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1219"), CStr(lCnt + 1)) & vbCrLf
+                            ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1219"), CStr(lCnt)) & vbCrLf
                         End If
 
                         'CHARGES "COLLECTION CHARGE" &/OR "EXCHANGE CHARGE(Forex Bills)" SHOULD NOT BE MORE THAN THE BILL AMOUNT
-                        If Exchange > occamount Then
+                        If .Exchange > .OCCAmount Then
                             lValid = False
-                            ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1220"), CStr(lCnt + 1)) & vbCrLf
+                            ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1220"), CStr(lCnt)) & vbCrLf
                         End If
                         'RETURN CODE
                         If .Returned = 1 Then
