@@ -68,6 +68,7 @@ Partial Public Class bOCCOBCReceive
                 lvSuccess = False
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1226") & vbCrLf
             End If
+            If Not lvSuccess Then Exit Try
             '=======================================================================================
             'Instantiating Business Components'======================================
             '=======================================================================================
@@ -440,9 +441,9 @@ Partial Public Class bOCCOBCReceive
                 If lvBillGenCtrl.CreditIntOCCReceiveLate And (Not pBillItem.Returned = 1) Then
                     If lvBillPayType = 1 Then
                         ' Days are counted from the OCC or OBC date, not from the purchase date.
-                        lvODDays = pWorkingDate - lvTempStr.occdate
+                        lvODDays = (CDate(pWorkingDate) - CDate(lvTempStr.occdate)).Days
                     Else
-                        lvODDays = pWorkingDate - lvTempStr.OBCdate
+                        lvODDays = (CDate(pWorkingDate) - CDate(lvTempStr.OBCdate)).Days
                     End If
                     If lvODDays > lvBillGenCtrl.CreditIntAfterDays Then
                         If lvBillPayType = 1 Then
