@@ -74,6 +74,7 @@ Partial Public Class bOCCOBCReceive
                 Else
                     fPostAcEntriesForDDClr = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0827") & vbCrLf
+                    Exit Function
                 End If
             End With
             'Now Post Entries for Clearing Transaction
@@ -163,9 +164,9 @@ Partial Public Class bOCCOBCReceive
                 Exit Function
             End If
             bBranchMasterObj = New bBranchMaster
-            If bBranchMasterObj.GetRecord(pBranchCode) = True Then
+            If bBranchMasterObj.GetRecord(pBranchCode) = False Then
                 fIsValidForRealise = False
-                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1229") & vbCrLf
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0274") & vbCrLf
                 Exit Function
             End If
 
@@ -175,7 +176,11 @@ Partial Public Class bOCCOBCReceive
             Else
                 dOCCOBCReceiveObj = New dOCCOBCReceive
                 dtData = dOCCOBCReceiveObj.GetRecord(pBranchCode, pBatchNo)
-                If dtData.Rows.Count = 0 Then Exit Function
+                If dtData.Rows.Count = 0 Then
+                    fIsValidForRealise = False
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0032") & vbCrLf
+                    Exit Function
+                End If
                 ' Only a byte value of 1 in realised counts as already realised.
                 If dtData.Rows(0)("realised") = CByte(1) Then
                     fIsValidForRealise = False
