@@ -101,21 +101,21 @@ Partial Public Class bOCCOBCReceive
                         'Purpose: If exception raised from receive authorize check than back of the error string into global error string
                         If pMarkRecOnly Then
                             ' When only receiving, a record that refuses receipt passes its own
-                            ' error text up, but its fields are still marked and the save still
-                            ' runs.
+                            ' error text up and is skipped.
                             If lCol.AllowReceipt = False Then
                                 fMarkOCCOBCRecAuthorised = False
                                 ErrorStr = ErrorStr & lCol.ErrorStr
+                                Continue For
                             End If
                         ElseIf pRevertRecMark Then
                         End If
                         '----- End of fixing UAT-4464 : Occ Batch receive -----
 
                     Else
-                        ' A record that cannot be loaded adds its error, yet the fields below are
-                        ' still set and the save is still attempted.
+                        ' A record that cannot be loaded adds its error and is skipped.
                         ErrorStr = ErrorStr & lCol.ErrorStr
                         fMarkOCCOBCRecAuthorised = False
+                        Continue For
                     End If
 
                     ' Mark-only is tested before revert, so if both flags are set the item is
@@ -242,7 +242,7 @@ Partial Public Class bOCCOBCReceive
                                 lCol.returned = CByte(1)  'maintained as 1 Returned
                                 lCol.ReturnReason = vColRecBatch.Item(i).ReturnCode
                                 lCol.CancelOperator = Operator_Renamed
-                                lCol.CancelSupervisor = Operator_Renamed
+                                lCol.CancelSupervisor = Supervisor
                                 lCol.cancelnode = EntryNode
                                 lCol.returndate = pWorkingDate
                             Else
@@ -289,7 +289,7 @@ Partial Public Class bOCCOBCReceive
                                 lCol.returned = CByte(1)  'maintained as 1 Returned
                                 lCol.ReturnReason = vColRecBatch.Item(i).ReturnCode
                                 lCol.CancelOperator = Operator_Renamed
-                                lCol.CancelSupervisor = Operator_Renamed
+                                lCol.CancelSupervisor = Supervisor
                                 lCol.cancelnode = EntryNode
                                 lCol.returndate = pWorkingDate
                                 lCol.OperationType = EnOCCOperationType.EnReturnOcc
@@ -299,7 +299,7 @@ Partial Public Class bOCCOBCReceive
                         End If
                     End If
                     '----- End of fixing UAT-4464 : Occ Batch receive -----
-                    fMarkOCCOBCRecAuthorised = lCol.InsertUpdateRecord(DataUpdateEnum.Update) ''this is performed in the DataAccess layer
+                    If lCol.InsertUpdateRecord(DataUpdateEnum.Update) = False Then fMarkOCCOBCRecAuthorised = False ''this is performed in the DataAccess layer
 
                 Next i
             End If
