@@ -73,9 +73,7 @@ Partial Public Class bOCCOBCReceive
                         End If
 
                         ' Only DataUpdateEnum.Validate is requested here.
-                        If pbillcontrol.InsertUpdateRecord(DataUpdateEnum.Validate) = True Then
-                            fMarkOCCOBCRecRevoke = True
-                        Else
+                        If pbillcontrol.InsertUpdateRecord(DataUpdateEnum.Validate) = False Then
                             fMarkOCCOBCRecRevoke = False
                         End If
 
@@ -143,7 +141,7 @@ Partial Public Class bOCCOBCReceive
                     vBillYear = vColRecBatch.Item(vCurrentIndex).receiveyear
 
                     fValidateBatchBillNos = True
-                    For vIndex = 1 To vCount + 1
+                    For vIndex = 1 To vCount
                         ' The item is not compared with itself. A repeated pair is reported
                         ' once from each side, so it adds two messages.
                         If vIndex <> vCurrentIndex Then
