@@ -537,6 +537,7 @@ Public Class bOLTASTrn
 
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 'add a new row
+                rsMain.Rows.Clear()
                 rsRow = rsMain.NewRow
                 rsMain.Rows.Add(rsRow)
             End If
