@@ -238,7 +238,7 @@ Public Class bOfflineLimits
 
                 mChangeHistory.AddChanges(9999, _
                                           NewVoucherNumber, _
-                                          "OffLineLimits", "InActiveDate", _
+                                          "OffLineLimits", "SanctionDate", _
                                           mvarOSanctionDate, "Old SanctionDate: " & mvarOSanctionDate, mvarSanctionDateLoc, "New SanctionDate : " & mvarSanctionDateLoc, _
                                           mvarAcno, 0, _
                                           mBookDate, mvarOperator, 0, 0, 0, _
