@@ -136,10 +136,12 @@ Public Class bOperationMode
         Dim objOperationMode As Solroza.Banking.CBS.CBSData.dOperationMode
         Try
             objOperationMode = New Solroza.Banking.CBS.CBSData.dOperationMode
-            ' When nothing is loaded yet, GetRecord(Code) supplies the table and a new row is
-            ' appended. FillRs still writes row 0.
+            ' When nothing is loaded yet, the table for Code is fetched without changing the
+            ' properties. A new row is appended only when the table is empty. FillRs writes row 0.
             If rsMain Is Nothing Then
-                GetRecord(Code)
+                rsMain = objOperationMode.GetRecord(Code, Nothing)
+            End If
+            If rsMain.Rows.Count = 0 Then
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
