@@ -334,8 +334,8 @@ Public Class bOtherBankEmpMaster
     End Function
 
     ''' <summary>
-    ''' Approves the pending change and removes its history. The result is True whenever no
-    ''' exception is thrown, whatever the data layer returns. Authorised is written as the property
+    ''' Approves the pending change and removes its history. The result is what the data layer's
+    ''' save returns. Authorised is written as the property
     ''' currently holds it.
     ''' </summary>
     Public Function AuthorisedRecord() As Boolean
@@ -351,7 +351,7 @@ Public Class bOtherBankEmpMaster
                 FillRS()
             End If
             Dim Bool As Boolean = objData.InsertUpdateRecord(rsMain)
-            Return True
+            Return Bool
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "AuthorisedRecord", gModuleName)
