@@ -237,8 +237,8 @@ Public Class bPMMaster
             rsTmp = rsMain
             With rsTmp
                 .Rows(0).Item("Auto") = IIf(Me.Auto = 0, System.DBNull.Value, Me.Auto)
-                ' Dates are written exactly as held, including DBNull or Nothing.
-                .Rows(0).Item("REGISTRATIONDATE") = Me.REGISTRATIONDATE
+                ' Dates are written as held, including DBNull; Nothing is written as DBNull.
+                .Rows(0).Item("REGISTRATIONDATE") = IIf(IsNothing(Me.REGISTRATIONDATE), System.DBNull.Value, Me.REGISTRATIONDATE)
                 .Rows(0).Item("CustNo") = IIf(Me.CustNo = 0, System.DBNull.Value, Me.CustNo)
                 .Rows(0).Item("AMOUNT") = IIf(Me.AMOUNT = 0, System.DBNull.Value, Me.AMOUNT)
                 .Rows(0).Item("UTILISED") = IIf(Me.UTILISED = 0, System.DBNull.Value, Me.UTILISED)
@@ -248,7 +248,7 @@ Public Class bPMMaster
                 .Rows(0).Item("ASSIGNTO") = IIf(Me.ASSIGNTO = 0, System.DBNull.Value, Me.ASSIGNTO)
                 .Rows(0).Item("OPERATOR") = IIf(Me.Operator_ren = 0, System.DBNull.Value, Me.Operator_ren)
                 .Rows(0).Item("SUPERVISOR") = IIf(Me.Supervisor = 0, System.DBNull.Value, Me.Supervisor)
-                .Rows(0).Item("ENTRYDATE") = Me.EntryDate
+                .Rows(0).Item("ENTRYDATE") = IIf(IsNothing(Me.EntryDate), System.DBNull.Value, Me.EntryDate)
                 .Rows(0).Item("AUTHORISED") = IIf(Me.Authorised = 0, System.DBNull.Value, Me.Authorised)
                 ' The row's value is left untouched when the property is Nothing or DBNull.
                 ' Through this path the column can be set or changed, but not cleared.
