@@ -348,6 +348,7 @@ Public Class bPPFMaster
                 ' both the balance and the year are null or 0. A slot with only one of the two
                 ' set counts as used. Example: with Year1 and Year2 filled, the deposit goes
                 ' to Balance3 and CurrentYear goes to Year3.
+                Dim SlotFound As Boolean = False
                 For i As Integer = 1 To 20
                     If IsDBNull(dr("Balance" & i)) Then
                         BalInDB = 0
@@ -362,12 +363,13 @@ Public Class bPPFMaster
                     If BalInDB = 0 AndAlso YearInDB = 0 Then
                         dr("Balance" & i) = YearlyDeposit
                         dr("Year" & i) = CurrentYear
+                        SlotFound = True
                         Exit For
                     End If
                 Next i
                 ' The reset runs after the slot search, so the value copied into the slot is
-                ' the amount from before the reset.
-                dr("CurrentYearDeposit") = 0
+                ' the amount from before the reset. With no free slot the amount is kept.
+                If SlotFound Then dr("CurrentYearDeposit") = 0
                 dr("AvailableDeposit") = MaxDepositAmount
             Next
             SetBalanceForYearEndProcess = objData.InsertUpdateRecord(rsMain)
