@@ -527,6 +527,7 @@ Public Class bPayOrderTransactions
                         BCPOPaymentDate = IIf(IsDateNull(objPayOrderTxn.PaymentDate), Nothing, objPayOrderTxn.PaymentDate)
                         Exit Function
                     Case BCPOStatusEnum.Payment_Stopped
+                        InstrumentStatus = BCPOStatusEnum.Payment_Stopped
                         Exit Function
                     Case BCPOStatusEnum.Revalidated
                         InstrumentStatus = BCPOStatusEnum.Revalidated
