@@ -222,9 +222,8 @@ Public Class bPendingCharges
             ' can never reach the table for these columns. Amount, CollectedAmount and
             ' PendingAmount keep a zero as zero.
             dr("AcNo") = IIf(Acno = 0, DBNull.Value, Acno)
-            ' ChargesDate is written unchanged, so whatever the caller set, including Nothing,
-            ' goes to the column.
-            dr("ChargesDate") = ChargesDate
+            ' ChargesDate is written as set by the caller, and Nothing is stored as NULL.
+            dr("ChargesDate") = IIf(IsNothing(ChargesDate), DBNull.Value, ChargesDate)
             dr("Amount") = Amount
             dr("ChargesNo") = IIf(ChargesNo = 0, DBNull.Value, ChargesNo)
             dr("Operator") = IIf(OperatorID = 0, DBNull.Value, OperatorID)
@@ -259,7 +258,7 @@ Public Class bPendingCharges
         Const conRoutineName As String = "GetRecord"
         Dim dpc As dPendingCharges
         Try
-            dpc = New CBSData.dPendingCharges
+            dpc = New dPendingCharges
             rsMain = dpc.GetRecord(pAuto, Nothing)
             ' Any nonzero row count converts to True under Option Strict Off.
             If rsMain.Rows.Count Then
