@@ -573,7 +573,7 @@ Public Class bPensionMaster
             dr("CommencementDate") = IIf(IsDateNull(CommencementDate), DBNull.Value, CommencementDate)
             ' A negative Basic is stored as NULL. Zero is stored as zero.
             dr("Basic") = IIf(Basic < 0, DBNull.Value, Basic)
-            dr("CommutedAmount") = IIf(Basic < 0, DBNull.Value, CommutedAmount)
+            dr("CommutedAmount") = IIf(CommutedAmount < 0, DBNull.Value, CommutedAmount)
             dr("PensionType") = IIf(PensionType <= 0, DBNull.Value, PensionType)
 
             ' A blank or whitespace-only nominee name is stored as NULL and reads back as "".
