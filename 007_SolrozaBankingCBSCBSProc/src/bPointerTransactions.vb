@@ -695,7 +695,8 @@ Public Class bPointerTransactions
 
     ''' <summary>
     ''' Splits one pointer entry into new entries, each with its own branch running number as its
-    ''' reference number. The original is then marked with status 2.
+    ''' reference number. The original is then marked with status 2, but only when every split
+    ''' entry was saved; otherwise False is returned.
     ''' </summary>
     Public Function GenerateSplitEntries(ByVal pOrgAuto As Integer, ByVal pOrgTrnDate As DateTime, ByVal pOrgBrCode As Integer, ByVal pWorkingDate As DateTime, ByVal pOpr As Integer, ByVal pstrSplitData As String) As Boolean
         Dim objData As New dPointerTransactions
@@ -703,7 +704,9 @@ Public Class bPointerTransactions
         Dim dblRefNumber As Double
         Dim arrData, arrSplitData As Object
         Dim shtCnt As Short
+        Dim blnAllSaved As Boolean = True
         Try
+            DisplayMsg = ""
             rsOrgData = objData.GetRecord(pOrgAuto, pOrgTrnDate, pOrgBrCode)
             ' When the original is not found, ErrorStr is set and False is returned without
             ' throwing.
@@ -777,9 +780,11 @@ Public Class bPointerTransactions
 
                 ' Add mode rebuilds rsMain on every pass, so each split is saved as a fresh row.
                 If Me.InsertUpdateRecord(1) Then
-                    ' DisplayMsg is not cleared in this method, so the numbers are appended after
-                    ' any text left from an earlier call.
+                    ' DisplayMsg is cleared at the start of this method, so it holds only the
+                    ' numbers saved by this call.
                     DisplayMsg = DisplayMsg & dblRefNumber & ","
+                Else
+                    blnAllSaved = False
                 End If
             Next
 
@@ -790,8 +795,13 @@ Public Class bPointerTransactions
                 DisplayMsg = GetBusinessMessage(BusinessResource.CommonResource, "Msg1249") & DisplayMsg
             End If
 
-            ' The original is marked 2 however many splits were saved, including none. The
-            ' method's result reflects only this save of the original.
+            If Not blnAllSaved Then
+                GenerateSplitEntries = False
+                Exit Function
+            End If
+
+            ' The original is marked 2 only when every split was saved, including when there
+            ' were none. The method's result then reflects this save of the original.
             rsOrgData.Rows(0).Item("Status") = 2
 
             GenerateSplitEntries = objData.InsertUpdateRecord(rsOrgData)
