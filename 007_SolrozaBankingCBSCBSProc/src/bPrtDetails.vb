@@ -428,6 +428,7 @@ Public Class bPrtDetails
             dataLayer = New dPRTDetails
             rsMain = dataLayer.GetRecord(lgCode)
 
+            GetPRTDetails = rsMain
             If rsMain.Rows.Count <> 0 Then
                 FillProperties()
 
@@ -873,8 +874,9 @@ Public Class bPrtDetails
                 End If
 
                 mSql = mSql & " and b.Glacno=" & MAcno & " And  b.Code=" & myGSHead & "  And c.Code =" & myGHead & ""
-                ' The second half repeats the first against a different transaction table. Union
-                ' All keeps every row from both halves without removing duplicates.
+                ' On the working date the second half repeats the first against
+                ' Clearingtransactions, and Union All keeps every row from both halves. On any
+                ' other date both halves would read Monthlytransactions, so the second is empty.
                 mSql += " Union All "
 
                 mSql = mSql & "select b.GLacno,b.code as SubCode,c.code as HeadCode, b.descr as SubHeadDesc, " & _
@@ -907,21 +909,24 @@ Public Class bPrtDetails
                 End If
 
                 mSql = mSql & " and b.Glacno=" & MAcno & " And  b.Code=" & myGSHead & "  And c.Code =" & myGHead
+                If myDate <> mWorkingDt Then
+                    mSql = mSql & " and 1=0"
+                End If
 
             ElseIf mRep = mGovtReportOptions.gvtSummary Then   ' for summary 
 
                 ' The Receipt and Payment subqueries filter only on MAcno, mBranchID, crdr,
-                ' status, authorised and type. Every returned row therefore carries the same two
+                ' status, authorised, type and trndate. Every returned row therefore carries the same two
                 ' totals. The IsNull wrapper turns "no matching rows" into 0.
                 mSql = "select distinct c.code as HeadCode,c.descr as Head,b.code as subhead,b.descr as SubHeadDesc, " & _
                        " " & rsTrans.GetIsNullForSQL & "((select sum(amount) from " & mTable & " where " & _
                        "auto in  (select auto from trngovernment where acno=" & MAcno & ") " & _
                        " and crdr<4 and status=0 and authorised=1 and branchcode = " & mBranchID & _
-                       " and type<26),0) Receipt, " & _
+                       " and type<26 and trndate='" & CDate(myDate).ToString(SQLDATEFORMAT(False)) & "'),0) Receipt, " & _
                        " " & rsTrans.GetIsNullForSQL & "((select sum(amount) from " & mTable & " where " & _
                        "auto in  (select auto from trngovernment where acno=" & MAcno & ") " & _
                        " and crdr>3 and status=0 and authorised=1 and branchcode = " & mBranchID & _
-                       " and type<26),0) Payment, AC.CurrencyCode" & _
+                       " and type<26 and trndate='" & CDate(myDate).ToString(SQLDATEFORMAT(False)) & "'),0) Payment, AC.CurrencyCode" & _
                        " from governmentHead c,governmentsubhead b,trngovernment e, Accounts AC " & _
                        " Where AC.AcNo = e.AcNo and e.SubHead = b.Code And e.Head = c.Code And c.Code = b.HeadCode " & _
                        " and e.acno=" & MAcno & " and e.subhead=" & myGSHead & " and e.branchcode=" & mBranchID & _
