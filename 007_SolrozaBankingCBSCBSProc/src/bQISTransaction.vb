@@ -258,6 +258,8 @@ Public Class bQISTransaction
             ' The loaded row is dropped after every save. A later update without a fresh GetRecord
             ' takes the add-new path.
             rsMain = Nothing
+            blnPass = False
+            blnReject = False
             dTemp = Nothing
         End Try
     End Function
