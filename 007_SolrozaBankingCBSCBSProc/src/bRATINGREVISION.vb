@@ -224,9 +224,9 @@ Public Class bRATINGREVISION
             ' same value on both sides.
             With rsMain.Rows(0)
                 .Item("CBSACNO") = IIf(CBSACNO = 0, DBNull.Value, CBSACNO)
-                ' Written as it stands, so it must be a date or DBNull. FillProperties loads a
-                ' null as DBNull.
-                .Item("APPROVALDATE") = APPROVALDATE
+                ' Nothing is written as DBNull; any other value must be a date or DBNull.
+                ' FillProperties loads a null as DBNull.
+                .Item("APPROVALDATE") = IIf(IsNothing(APPROVALDATE), DBNull.Value, APPROVALDATE)
                 .Item("Code") = IIf(Code = 0, DBNull.Value, Code)
                 .Item("OLDRATE") = IIf(OLDRATE = 0, DBNull.Value, OLDRATE)
                 .Item("NEWRATE") = IIf(NEWRATE = 0, DBNull.Value, NEWRATE)
