@@ -400,7 +400,7 @@ Public Class bRateApproval
         Try
             dr("BeneficiaryCode") = IIf(_BeneficiaryCode = 0, DBNull.Value, _BeneficiaryCode)
             dr("AutoId") = IIf(_AutoId = 0, DBNull.Value, _AutoId)
-            dr("TrnDate") = IIf(_TrnDate = "", DBNull.Value, _TrnDate)
+            dr("TrnDate") = IIf(Convert.ToString(_TrnDate) = "", DBNull.Value, _TrnDate)
             ' For a Double, comparing with Nothing means comparing with 0.0, so an AcNo of 0
             ' is saved as NULL.
             dr("AcNo") = IIf(_AcNo = Nothing, DBNull.Value, _AcNo)
@@ -422,10 +422,10 @@ Public Class bRateApproval
             dr("Status") = IIf(_Status = 0, DBNull.Value, _Status)
             dr("AuthoInd") = IIf(_AuthoInd = 0, DBNull.Value, _AuthoInd)
             dr("OprUserId") = IIf(_OprUserId = 0, DBNull.Value, _OprUserId)
-            dr("OprRunDate") = IIf(_OprRunDate = "", DBNull.Value, _OprRunDate)
+            dr("OprRunDate") = IIf(Convert.ToString(_OprRunDate) = "", DBNull.Value, _OprRunDate)
             dr("TerminalId") = IIf(_TerminalId = 0, DBNull.Value, _TerminalId)
             dr("SupUserID") = IIf(_SupUserID = 0, DBNull.Value, _SupUserID)
-            dr("SupRunDate") = IIf(_SupRunDate = "", DBNull.Value, _SupRunDate)
+            dr("SupRunDate") = IIf(Convert.ToString(_SupRunDate) = "", DBNull.Value, _SupRunDate)
             dr("AuthoTerminalId") = IIf(_AuthoTerminalId = 0, DBNull.Value, _AuthoTerminalId)
 
         Catch ex As Exception
