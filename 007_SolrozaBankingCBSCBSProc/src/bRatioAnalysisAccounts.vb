@@ -109,6 +109,7 @@ Public Class bRatioAnalysisAccounts
                 rsMain.Rows.Add(rsRow)
             Else
                 With rsMain
+                    rsRow = .Rows(0)
 
                     rsRow("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
                     rsRow("Code") = IIf(Code = 0, DBNull.Value, Code)
