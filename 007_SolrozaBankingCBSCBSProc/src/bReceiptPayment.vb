@@ -1100,10 +1100,10 @@ Public Class bReceiptPayment
             dr("Operator") = IIf(m_OprUserId = 0, DBNull.Value, m_OprUserId)
             ' The operator run date is treated as a day, and the current clock time is added
             ' to it. For example, a value at midnight saved at 14:05:09 is stored as that day
-            ' at 14:05:09. Any time part already on the value is kept, and the clock time is
-            ' added on top of it. m_OprRunDate must convert with CDate. The empty string that
+            ' at 14:05:09. Any time part already on the value is dropped first, so the clock
+            ' time replaces it. m_OprRunDate must convert with CDate. The empty string that
             ' FillProperties leaves for a missing date throws here, and the whole save fails.
-            dr("OprRundate") = CDate(m_OprRunDate).AddHours(Date.Now.Hour).AddMinutes(Date.Now.Minute).AddSeconds(Date.Now.Second)
+            dr("OprRundate") = CDate(m_OprRunDate).Date.AddHours(Date.Now.Hour).AddMinutes(Date.Now.Minute).AddSeconds(Date.Now.Second)
             dr("BeneficiaryCode") = IIf(m_BeneficiaryCode = 0, DBNull.Value, m_BeneficiaryCode)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", gModuleName)
@@ -1216,7 +1216,9 @@ Public Class bReceiptPayment
                     ' On pass, the header is written before any cash or ledger step, so a
                     ' failure further down leaves it stored as passed along with any entries
                     ' already inserted.
-                    mydata.UpdateData(dtMain)
+                    If mydata.UpdateData(dtMain) = False Then
+                        Me.ErrorStr = "Unable to update the record for authorisation." : Return False
+                    End If
 
 
                     ' strRefNo is a single space. Particulars is trimmed before the space is
@@ -1644,7 +1646,7 @@ Public Class bReceiptPayment
                     drCash("Credit") = 0
                     drCash("Payment") = 1
                     drCash("Debit") = Amount
-                    drCash("ClosingBalance") = Amount
+                    drCash("ClosingBalance") = -Amount
                     drCash("C10000") = C10000
                     drCash("C5000") = C5000
                     drCash("C2000") = C2000
@@ -1676,7 +1678,7 @@ Public Class bReceiptPayment
                     drCash = dtCash.Rows(0)
                     drCash.BeginEdit()
 
-                    drCash("Credit") = drCash("Credit") + Amount - drCashDtl("Amount")
+                    drCash("Debit") = drCash("Debit") + Amount - drCashDtl("Amount")
                     drCash("ClosingBalance") = CDbl(drCash("OpeningBalance")) + CDbl(drCash("Credit")) - CDbl(drCash("Debit"))
 
                     ' Note counts add back what the old detail row held and take off the new
@@ -1791,7 +1793,7 @@ Public Class bReceiptPayment
                         drCash("Credit") = 0
                         drCash("Payment") = 1
                         drCash("Debit") = Amount
-                        drCash("ClosingBalance") = Amount
+                        drCash("ClosingBalance") = -Amount
                         drCash("C10000") = C10000
                         drCash("C5000") = C5000
                         drCash("C2000") = C2000
@@ -2020,8 +2022,8 @@ Public Class bReceiptPayment
     ''' <summary>
     ''' Creates one teller cash transaction and its daily transaction for each detail row. It
     ''' then writes the new daily transaction number, scroll and batch back into the row, so
-    ''' that the detail save and PassRejectRecord can use them. It returns True unless an
-    ''' exception is thrown, even when a single row's insert reports False.
+    ''' that the detail save and PassRejectRecord can use them. It returns False as soon as
+    ''' one row's insert reports False, and True when every row succeeds.
     ''' </summary>
     Public Function InsertData1(ByVal pModuleId As Int32) As Boolean
         Dim obCT As bCashierTransactions
@@ -2126,12 +2128,13 @@ Public Class bReceiptPayment
                         tdupdateScroll = obCT.MyDailyTrn.ScrollID
                         tdupdate = obCT.MyDailyTrn.TDBatchNumber
                         ' DailyAuto is the link PassRejectRecord uses to reach this cash
-                        ' transaction. A row whose insert returned False keeps its old
-                        ' DailyAuto, ScrollId and TDBatchNumber, and the loop carries on to
-                        ' the next row.
+                        ' transaction. A row whose insert returns False stops the loop, and
+                        ' False is returned with ErrorStr set.
                         dr.Item("DailyAuto") = obCT.MyDailyTrn.TrnAuto
                         dr.Item("ScrollId") = tdupdateScroll
                         dr.Item("TDBatchNumber") = tdupdate
+                    Else
+                        Me.ErrorStr = obCT.ErrorStr : Return False
                     End If
 
                     obCT = Nothing
@@ -2299,6 +2302,7 @@ Public Class bReceiptPayment
                 Me.PartyName = ""
                 Me.PartyCurrency = ""
                 Me.CbsAccountNo = ""
+                Me.AcNo = 0
                 Me.PartyAddress1 = ""
                 Me.PartyAddress2 = ""
                 Me.PartyAddress3 = ""
