@@ -569,16 +569,15 @@ Partial Public Class bRemitBrParameters
             If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads using the current BranchCode, RemitType and AccountCode as the key. In
                 ' new mode, no row is expected to exist for that key.
-                GetRecord(BranchCode, RemitType, AccountCode)
+                rsMain = New CBSData.dRemitBrParameters().GetRecord(BranchCode, RemitType, AccountCode, Nothing)
             End If
 
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' NewRow takes the schema from the fetched table, so the column names FillRs
                 ' writes to are present.
                 dr = rsMain.NewRow()
-                ' When the fetch returned no rows, this added row becomes Rows(0), which is the
-                ' row FillRs fills.
-                rsMain.Rows.Add(dr)
+                ' The added row is placed at Rows(0), which is the row FillRs fills.
+                rsMain.Rows.InsertAt(dr, 0)
             Else
                 ' This must run before FillRs. RecordChanges reads the old values from rsMain row
                 ' 0, and FillRs then overwrites that row with the new values. Reversing the order
