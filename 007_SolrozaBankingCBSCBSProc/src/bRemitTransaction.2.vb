@@ -290,7 +290,14 @@ Partial Public Class bRemitTransaction : Inherits BusinessCommon
         Try
             ' The branch working date is fetched before the record is loaded.
             vWorkingDate = FetchWorkingDate(pBranchCode)
+            ' The data layer's last argument is a whole query, so the account is not passed there.
+            ' A BC/PO account in pBcPOAcNo keeps only the rows whose DraftCode is that account.
             rsMain = New dRemitTransaction().GetRecord(pBranchCode, pInstAlpha, pInstNo, pInstDate, pRemitCancelType, "")
+            If pBcPOAcNo <> "" Then
+                For intRow As Integer = rsMain.Rows.Count - 1 To 0 Step -1
+                    If IsDBNull(rsMain.Rows(intRow)("DraftCode")) OrElse CDbl(rsMain.Rows(intRow)("DraftCode")) <> Val(pBcPOAcNo) Then rsMain.Rows.RemoveAt(intRow)
+                Next
+            End If
             ' GetRecord returns True only when a row was found. Otherwise the Boolean default
             ' False is returned and the properties are not refilled.
             If rsMain.Rows.Count <> 0 Then
