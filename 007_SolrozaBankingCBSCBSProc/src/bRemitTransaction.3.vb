@@ -335,7 +335,7 @@ Partial Public Class bRemitTransaction
                 If OperationType = EnumClass.RemitTransOperationType.DDLost Or OperationType = EnumClass.RemitTransOperationType.BCPOStopPay Then
                     SetUpdateMode = True
                 Else
-                    SetUpdateMode = True
+                    SetUpdateMode = False
                     If .GetRecord(InstrumentAlpha, InstrumentNumber, DDBCType, Nothing) = True Then
                     Else
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1282")
@@ -368,7 +368,7 @@ Partial Public Class bRemitTransaction
                 .SUBTRCODE = DDBC
                 .Favouring = Me.Favouring
                 .BranchCode = Me.BranchCode
-                .Status = 0
+                If Not (RejectEntry = True And (OperationType = EnumClass.RemitTransOperationType.DDPaidInventory Or OperationType = EnumClass.RemitTransOperationType.BCPOPaidInventory)) Then .Status = 0
                 .Remark1 = ""
                 .Remark2 = ""
                 ' Each operation fills a different audit field. Found uses the reversal
@@ -400,14 +400,10 @@ Partial Public Class bRemitTransaction
                             Exit Function
                         End If
                     Else
-                        If .GetRecord(InstrumentAlpha, InstrumentNumber, DDBCType, Nothing) = True Then
-                            If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
-                                ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1283")
-                                fMarkDDLost = False
-                                Exit Function
-                            End If
-                        Else
-                            ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1284")
+                        ' The record loaded above is updated with the values set here. Loading it
+                        ' again, now under the new OperationType, would lose them.
+                        If .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
+                            ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1283")
                             fMarkDDLost = False
                             Exit Function
                         End If
