@@ -133,6 +133,7 @@ Partial Public Class bRemitTransaction
             End If
             If Not mRemitPara.GetRecord(BranchCode, RemittanceParam.RemitDDPara, DraftCode) Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1308") & vbCrLf
+                If OperationType = RemitTransOperationType.IssueDD Then IsValidDD = False
             End If
             BankNature = GetBankNature()
             If OperationType = RemitTransOperationType.IssueDD Or OperationType = RemitTransOperationType.IssueDupDD Then
@@ -328,15 +329,6 @@ Partial Public Class bRemitTransaction
             End If
 
             ' Any nonzero ChargeDebitBy counts as true here.
-            If ChargeDebitBy Then
-                If DebitAcno = 0 Then
-                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1306") & vbCrLf
-                    IsValidBCPO = False
-                ElseIf Not mCustAcMas.GetRecord(DebitAcno) Then
-                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1307") & vbCrLf
-                    IsValidBCPO = False
-                End If
-            End If
             If ChargeDebitBy Then
                 If DebitAcno = 0 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1306") & vbCrLf
