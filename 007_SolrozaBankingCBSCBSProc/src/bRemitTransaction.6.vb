@@ -115,10 +115,9 @@ Partial Public Class bRemitTransaction
                         .Supervisor = Me.Supervisor
                         .EntryTime = TimeOfDay
 
-                        ' The instrument details go to mTrnDailyMtlyTrans.RemitDetails, not to
-                        ' lTrnDaily. mTrnDailyMtlyTrans must already exist, for example after
-                        ' FetchDdDetails.
-                        With mTrnDailyMtlyTrans.RemitDetails
+                        ' The instrument details go to lTrnDaily.RemitDetails, the same object
+                        ' that is inserted below.
+                        With lTrnDaily.RemitDetails
                             .InstrumentAlpha = Me.InstrumentAlpha
                             .InstrumentNumber = Me.InstrumentNumber
                             ' Only the BC type gives "BC". Every other type is stored as "DD".
@@ -178,6 +177,8 @@ Partial Public Class bRemitTransaction
 
             'TRN_REMIT_DETAILS
             '    Main Details
+
+            fPostAcEntriesForDupIssue = True
 
             With Me.mTrnDailyMtlyTrans.RemitDetails
                 ' Val reads the leading number of the text. "12ab" gives 12, and text with no
@@ -444,7 +445,7 @@ Partial Public Class bRemitTransaction
                 End If
             End With
 
-            UpdatePayOrderOnDuplicate = False
+            UpdatePayOrderOnDuplicate = True
 
         Catch Ex As Exception
             Throw LANVOVEXError(Ex, "UpdatePayOrderOnDuplicate", gModuleName)
@@ -473,7 +474,7 @@ Partial Public Class bRemitTransaction
             With lObjBranch
 
                 'Fetch Record of the Perticular Branch 
-                If .GetRecord(BranchCode) Then
+                If .GetRecord(pBranchCode) Then
 
                     'Get the Last Main Code 
                     lLastBillTransNo = IIf(IsDBNull(.LastRemitTransNo), 0, .LastRemitTransNo) + 1
