@@ -359,7 +359,7 @@ Public Class bRiskCategoryParameters
                     End If
                     If BaseType <> Me.BaseType Then
                         recordChanged = True
-                        bizHeaders.AddChanges(changeBy, UpdateAuto, "RiskCategoryParameters", "BaseType", CStr(BaseType), Me.BaseType & " Old BaseType: " & BaseType, CStr(Me.BaseType), Me.BaseType & " New BaseType: " & Me.BaseType, autoNo, 0, workingDate, Operator_Renamed, Operator_Renamed, 1, CShort(Me.CorrectedNode), DBNull.Value, autoNo, CDec(0), Val(CStr(changeNode)), Me.CorrectedNode)
+                        bizHeaders.AddChanges(changeBy, UpdateAuto, "RiskCategoryParameters", "BaseType", CStr(BaseType), Me.mvarCurrencyCode & " Old BaseType: " & BaseType, CStr(Me.BaseType), Me.mvarCurrencyCode & " New BaseType: " & Me.BaseType, autoNo, 0, workingDate, Operator_Renamed, Operator_Renamed, 1, CShort(Me.CorrectedNode), DBNull.Value, autoNo, CDec(0), Val(CStr(changeNode)), Me.CorrectedNode)
                     End If
                 End With
             End With
