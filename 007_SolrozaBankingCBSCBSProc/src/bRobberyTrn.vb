@@ -148,9 +148,9 @@ Public Class bRobberyTrn
     Private Sub FillProperties()
         Try
             With rsMain
-                Auto = IIf(IsDBNull(.Rows(0).Item("Auto")), System.DBNull.Value, .Rows(0).Item("Auto"))
+                Auto = IIf(IsDBNull(.Rows(0).Item("Auto")), 0, .Rows(0).Item("Auto"))
                 TrnDate = IIf(IsDBNull(.Rows(0).Item("TrnDate")), System.DBNull.Value, .Rows(0).Item("TrnDate"))
-                BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), System.DBNull.Value, .Rows(0).Item("BranchCode"))
+                BranchCode = IIf(IsDBNull(.Rows(0).Item("BranchCode")), 0, .Rows(0).Item("BranchCode"))
                 AcNo = IIf(IsDBNull(.Rows(0).Item("AcNo")), 0, .Rows(0).Item("AcNo"))
                 Amount = IIf(IsDBNull(.Rows(0).Item("Amount")), 0, .Rows(0).Item("Amount"))
                 Particulars = IIf(IsDBNull(.Rows(0).Item("Particulars")), "", .Rows(0).Item("Particulars"))
