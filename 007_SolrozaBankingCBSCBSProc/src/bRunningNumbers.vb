@@ -83,15 +83,15 @@ Public Class bRunningNumbers
         Dim objData As New dRunningNumbers
 
         Try
-            ''check if object is nothing
-            If rsMain Is Nothing Then
-                rsMain = New DataTable
-                GetRecord(Name)
+            ''check if object is nothing or has no columns loaded
+            If rsMain Is Nothing OrElse rsMain.Columns.Count = 0 Then
+                ' Loaded directly, so the properties stay as the caller set them.
+                rsMain = objData.GetRecord(Name)
             End If
 
             ' UpdateMode is compared with the literal 1 to append a blank row. FillRs writes
-            ' Rows(0), so the appended row is filled only when the table was empty.
-            If UpdateMode = 1 Then rsMain.Rows.Add()
+            ' Rows(0), so any loaded rows are cleared first and the appended row is filled.
+            If UpdateMode = 1 Then rsMain.Rows.Clear() : rsMain.Rows.Add()
             FillRs()
 
             InsertUpdateRecord = objData.InsertUpdateRecord(rsMain)
