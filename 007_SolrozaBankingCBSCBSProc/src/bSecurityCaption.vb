@@ -239,7 +239,7 @@ Public Class bSecurityCaption
         Else
             ' Reloads the stored row by key, so FillRs writes over an existing row instead of
             ' adding one. If the key is not found, rsMain is empty and Rows(0) in FillRs throws.
-            Call Me.GetRecord(Me.SecurityBaseCode, Me.FieldNumber)
+            rsMain = lobjAD.GetRecord(Me.SecurityBaseCode, Me.FieldNumber)
         End If
 
         FillRs()
