@@ -272,6 +272,7 @@ Public Class bSecurityData : Inherits BusinessCommon
             Dim objData As dSecurityData
             Dim rsMain As New DataTable
             objData = New dSecurityData
+            rsMain = objData.GetList(pAcNo, pLimitNumber)
             If rsMain.Rows.Count <> 0 Then
                 Return rsMain
             Else
@@ -379,6 +380,7 @@ Public Class bSecurityData : Inherits BusinessCommon
         Try
             Dim objData As New dSecurityData
             objData.DeleteSecurityDataWithoutLimit(pAcNo)
+            DeleteSecurityDataWithoutLimit = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteSecurityDataWithoutLimit", gModuleName)
         End Try
@@ -400,10 +402,8 @@ Public Class bSecurityData : Inherits BusinessCommon
             objData = New dSecurityData
             rsMain = objData.GetTotalSecurityAmtForSecId(pSecId)
             If rsMain.Rows.Count > 0 Then
-                ' Appending "" turns DBNull into "", which Val reads as 0. Val reads digits
-                ' until the first character it cannot use, so "12500.75" gives 12500.75 and
-                ' "1,250" gives 1.
-                Return Val(rsMain.Rows(0).Item("TotalSec") & "")
+                ' DBNull is read as 0; any other value is converted to Decimal directly.
+                Return CDec(IIf(IsDBNull(rsMain.Rows(0).Item("TotalSec")), 0, rsMain.Rows(0).Item("TotalSec")))
             Else
                 Return 0
             End If
