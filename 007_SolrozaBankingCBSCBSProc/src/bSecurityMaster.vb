@@ -538,7 +538,7 @@ Public Class bSecurityMaster
             With rsMain
                 lComments = "SecurityMaster"
                 ' An error while comparing or logging a field stops the remaining fields. The
-                ' flag collected so far is returned without raising the error.
+                ' error is raised to the caller.
                 Try
                     'Customer No
                     If IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, (.Rows(0)("CustomerNo"))) <> Me.CustomerNo Then
@@ -577,40 +577,46 @@ Public Class bSecurityMaster
                     End If
                     'EntrySpr
                     If IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, (.Rows(0)("EntrySpr"))) <> Me.EntrySpr Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntrySpr", IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), "Old Residence EntrySpr:" & IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), CStr(Me.EntrySpr), "New Residence EntrySpr:" & CStr(Me.EntrySpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntrySpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntrySpr", IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), "Old Residence EntrySpr:" & IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), CStr(Me.EntrySpr), "New Residence EntrySpr:" & CStr(Me.EntrySpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'EntryNode
                     If IIf(IsDBNull(.Rows(0)("EntryNode")), 0, (.Rows(0)("EntryNode"))) <> Me.EntryNode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryNode", IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), "Old Residence EntryNode:" & IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), CStr(Me.EntryNode), "New Residence EntryNode:" & CStr(Me.EntryNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryNode, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryNode", IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), "Old Residence EntryNode:" & IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), CStr(Me.EntryNode), "New Residence EntryNode:" & CStr(Me.EntryNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'EntryTime
-                    If IIf(IsDBNull(.Rows(0)("EntryTime")), 0, (.Rows(0)("EntryTime"))) <> Me.EntryTime Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryTime", IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), "Old Residence EntryTime:" & IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), CStr(Me.EntryTime), "New Residence EntryTime:" & Me.EntryTime, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryTime, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    If (.Rows(0)("EntryTime") & "") <> (Me.EntryTime & "") Then
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryTime", IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), "Old Residence EntryTime:" & IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), Me.EntryTime & "", "New Residence EntryTime:" & Me.EntryTime, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'Status
                     If IIf(IsDBNull(.Rows(0)("Status")), 0, (.Rows(0)("Status"))) <> Me.Status Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Status", IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), "Old Residence Status:" & IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), CStr(Me.Status), "New Residence Status:" & CStr(Me.Status), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.Status, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Status", IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), "Old Residence Status:" & IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), CStr(Me.Status), "New Residence Status:" & CStr(Me.Status), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'Authorised
                     If IIf(IsDBNull(.Rows(0)("Authorised")), 0, (.Rows(0)("Authorised"))) <> Me.Authorised Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Authorised", IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), "Old Residence Authorised:" & IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), CStr(Me.Authorised), "New Residence Authorised:" & CStr(Me.Authorised), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.Authorised, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Authorised", IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), "Old Residence Authorised:" & IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), CStr(Me.Authorised), "New Residence Authorised:" & CStr(Me.Authorised), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'AllotmentOpr
                     If IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, (.Rows(0)("AllotmentOpr"))) <> Me.AllotmentOpr Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentOpr", IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), "Old Residence AllotmentOpr:" & IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), CStr(Me.AllotmentOpr), "New Residence AllotmentOpr:" & CStr(Me.AllotmentOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.AllotmentOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentOpr", IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), "Old Residence AllotmentOpr:" & IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), CStr(Me.AllotmentOpr), "New Residence AllotmentOpr:" & CStr(Me.AllotmentOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                     'AllotmentNode
                     If IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, (.Rows(0)("AllotmentNode"))) <> Me.AllotmentNode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentNode", IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), "Old Residence AllotmentNode:" & IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), CStr(Me.AllotmentNode), "New Residence AllotmentNode:" & CStr(Me.AllotmentNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.AllotmentNode, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentNode", IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), "Old Residence AllotmentNode:" & IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), CStr(Me.AllotmentNode), "New Residence AllotmentNode:" & CStr(Me.AllotmentNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                        lRowchange = True
+                    End If
+                    'MortgageNo
+                    If IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, (.Rows(0)("MortgageNo"))) <> Me.MortgageNo Then
+                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "MortgageNo", IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), "Old Residence MortgageNo:" & IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), CStr(Me.MortgageNo), "New Residence MortgageNo:" & CStr(Me.MortgageNo), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
                         lRowchange = True
                     End If
                 Catch ex As Exception
+                    Throw
                 End Try
             End With
 
