@@ -124,12 +124,11 @@ Public Class bShareCapitalShortFall
     End Sub
 
     ''' <summary>
-    ''' Writes the properties into row 0. On Insert after an empty fetch, that row is the one just
-    ''' added.
+    ''' Writes the properties into the row held in dr. InsertUpdateRecord sets it to row 0 on Update
+    ''' and to the row just added on Insert.
     ''' </summary>
     Private Sub FillRs()
         Try
-            dr = rsMain.Rows(0)
 
             dr("PatternNo") = PatternNo
             dr("LimitFrom") = LIMITFROM
@@ -185,10 +184,9 @@ Public Class bShareCapitalShortFall
 
             If rsMain Is Nothing Or UpdateMode = DataUpdateEnum.Insert Then
                 ' On Insert, rsMain is reloaded by key so the next line has a table to add the new
-                ' row to. If no row matches, GetRecord leaves the properties as the caller set
-                ' them. If a row already matches, FillProperties replaces them with the stored
-                ' values.
-                GetRecord(PatternNo, LIMITFROM, LIMITTO)
+                ' row to. The table is loaded directly, so the properties stay as the caller set
+                ' them.
+                rsMain = objData.GetRecord(PatternNo, CDbl(LIMITFROM), CDbl(LIMITTO), Nothing)
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
