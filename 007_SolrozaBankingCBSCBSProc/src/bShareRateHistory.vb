@@ -233,6 +233,7 @@ Public Class bShareRateHistory : Inherits BusinessCommon
 						End If
 					Else
 						If Val(arrData(0)) = 0 Then
+							objRateHistory = New bShareRateHistory
 							objRateHistory.EffectiveDate = vrEffDate
 							objRateHistory.ScriptCode = strScriptCode
 							objRateHistory.Operator_Renamed = lgOpr
