@@ -615,7 +615,7 @@ Public Class bShareScriptMaster
         Try
 
 
-            PassReject = True
+            PassReject = False
             ' When lgAuto matches no row, nothing is changed and no correction batch is updated.
             If GetRecord(lgAuto) Then
                 ' Supervisor and Authorised = 1 are set for both pass and reject, before the
@@ -733,7 +733,7 @@ Public Class bShareScriptMaster
                         RecordChanges = True
                     End If
                     If IIf(IsDBNull(.Rows(0).Item("StockExchg")), 0, .Rows(0).Item("StockExchg")) <> StockExchg Then
-                        udtChngHis.AddChanges(0, CorrNo, "ShareScriptMaster", "StockExchg", IIf(IsDBNull(.Rows(0).Item("StockExchg")), "", .Rows(0).Item("StockExchg")), "Old Residence StockExchg:" & IIf(IsDBNull(.Rows(0).Item("StockExchg")), "", .Rows(0).Item("StockExchg")), StockExchg, "New Residence StockExchg:" & StockExchg, Auto, 0, WorkingDate, 0, 0, 0, 0, DBNull.Value, Auto)
+                        udtChngHis.AddChanges(0, CorrNo, "ShareScriptMaster", "StockExchg", IIf(IsDBNull(.Rows(0).Item("StockExchg")), "", .Rows(0).Item("StockExchg")), "Old Residence StockExchg:" & IIf(IsDBNull(.Rows(0).Item("StockExchg")), "", .Rows(0).Item("StockExchg")), StockExchg, "New Residence StockExchg:" & StockExchg, Auto, 0, WorkingDate, CorrectionOpr, 0, 0, 0, DBNull.Value, Auto)
                         RecordChanges = True
                     End If
                     If IIf(IsDBNull(.Rows(0).Item("LastPrice")), 0, .Rows(0).Item("LastPrice")) <> LastPrice Then
@@ -859,7 +859,6 @@ Public Class bShareScriptMaster
 
         Dim intLoop As Short
         Dim udtChngHis As dChangeHistory
-        Dim udtCollAgentCityMap As New dCMSCollAgentCityMap
         Dim intTableCode As Short
 
         Try
@@ -888,7 +887,6 @@ Public Class bShareScriptMaster
                             ' loaded by PassReject. If a batch holds several entries for one
                             ' field, the last one in the list is the value left in the row.
                             rsMain.Rows(0)(intLoop) = drChanges("OldValue")
-                            udtCollAgentCityMap.InsertUpdateRecord(rsMain)
                         End If
                     Next
                 Next
