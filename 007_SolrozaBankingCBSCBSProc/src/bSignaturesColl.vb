@@ -654,13 +654,14 @@ Partial Public Class bSignaturesColl
                         End If
 
                         ' Delete_Update builds its new row from the stored row fetched above. Key
-                        ' fields come from that row when not null, and sign, photo and operator
-                        ' data come from the collection item. PrevAuto points the new row at the
-                        ' old row's Auto.
+                        ' fields other than the customer number come from that row when not null,
+                        ' and customer number, sign, photo and operator data come from the
+                        ' collection item. PrevAuto points the new row at the old row's Auto.
                         If .Item(lCount).Status = bSignatures.eSignStatus.eDelete_Update Then
 
 
                             If Not ldtSignatures.Rows(0).IsNull("BranchCode") Then objSignatures.BranchCode = ldtSignatures.Rows(0).Item("BranchCode")
+                            objSignatures.CustNo = .Item(lCount).CustNo
 
                             If Not ldtSignatures.Rows(0).IsNull("AcNo") Then objSignatures.AcNo = ldtSignatures.Rows(0).Item("AcNo")
                             If Not ldtSignatures.Rows(0).IsNull("SignatoriesNo") Then objSignatures.SignatoriesNo = ldtSignatures.Rows(0).Item("SignatoriesNo")
@@ -1002,7 +1003,7 @@ Partial Public Class bSignaturesColl
                                 If Not IsDBNull(mRowView("photo")) Then bytPhoto = CType(mRowView("photo"), Byte())
 
                                 With objCustomerSignatures
-                                    Add(pBranchCode, .CustNo, pAcno, 0, .Operator_Renamed, objJoint.Item(lSignCount).Name, bytSign, bytPhoto, .Operator_Renamed, .Supervisor, .Authorised, , , .Status, "RED", mRowView("EntryTime").ToString)
+                                    Add(pBranchCode, objJoint.Item(lSignCount).CustNo, pAcno, 0, .Operator_Renamed, objJoint.Item(lSignCount).Name, bytSign, bytPhoto, .Operator_Renamed, .Supervisor, .Authorised, , , .Status, "RED", mRowView("EntryTime").ToString)
 
                                 End With
                                 Exit For
