@@ -134,6 +134,7 @@ Public Class bSkipcharges
         mvarchg3 = IIf(IsDBNull(.Rows(0)("chg3")), 0, .Rows(0)("chg3"))
         mvarOpr = IIf(IsDBNull(.Rows(0)("opr")), 0, .Rows(0)("opr"))
         mvarEntrynode = IIf(IsDBNull(.Rows(0)("Entrynode")), 0, .Rows(0)("Entrynode"))
+        mvarCorropr = IIf(IsDBNull(.Rows(0)("Corropr")), 0, .Rows(0)("Corropr"))
         mvarCorrEntrynode = IIf(IsDBNull(.Rows(0)("CorrEntrynode")), 0, .Rows(0)("CorrEntrynode"))
         mvarStatus = IIf(IsDBNull(.Rows(0)("status")), 0, .Rows(0)("status"))
 
@@ -208,13 +209,13 @@ Public Class bSkipcharges
         ' its columns before a row is added or filled.
         If rsMain Is Nothing Then
           rsMain = New DataTable
-          GetRecord(Acno)
+          rsMain = ds.GetRecord(Acno, "")
         End If
-        ' If the fetch found nothing, the blank row added here becomes row 0, which FillRs fills.
-        ' An update writes into the loaded row 0, so one must already exist.
+        ' An insert puts a new row at row 0, which FillRs fills. An update writes into the loaded
+        ' row 0, so one must already exist.
         If UpdateMode = DataUpdateEnum.Insert Then
           nRow = rsMain.NewRow
-          rsMain.Rows.Add(nRow)
+          rsMain.Rows.InsertAt(nRow, 0)
         End If
         FillRs(UpdateMode)
         InsertUpdateRecord = ds.InsertUpdateRecord(rsMain)
