@@ -109,7 +109,7 @@ Partial Public Class bStandingInstruction
                     If objDailyTransactions.Accounts.DepositMaster.Lien = EnumLienStatus.LIEN_MARK Then
                         If objLien Is Nothing Then objLien = New dLien
                         m = objLien.GetList(oRow("DebitAcno"), cnt, Nothing)
-                        tmpRows = m.Select("LienForAccount=" & oRow("CreditAcno") & " and indicator is null or indicator=0")
+                        tmpRows = m.Select("LienForAccount=" & oRow("CreditAcno") & " and (indicator is null or indicator=0)")
                         ' This message has bGood False, so it alerts without moving the date or
                         ' charging.
                         If tmpRows.Length = 0 Then
@@ -308,7 +308,7 @@ Partial Public Class bStandingInstruction
                                                 Else
                                                     dblYearRentAmt = objLockerAccount.LockerRent
                                                 End If
-                                                If objLockerAccount.DueDate < intYearEndDate Then numDy = DateDiff(DateInterval.Day, objLockerAccount.DueDate, intLockerDueDate)
+                                                If objLockerAccount.DueDate < intYearEndDate Then numDy = DateDiff(DateInterval.Day, objLockerAccount.DueDate, intLockerDueDate) Else numDy = 0
                                                 ' The rent for the days up to the year end is
                                                 ' pro-rated. Example: rent 1,825 over 100 days gives
                                                 ' 1,825 * 100 / 365 = 500, and service tax is
@@ -585,8 +585,8 @@ Partial Public Class bStandingInstruction
                                     End If
 
                                     If oRow("CreditTO") = EnumDebitTo.IIFTSB Then
-                                        ' Any error writing the ECS record is caught and dropped,
-                                        ' so the SI still goes on to charges and the date update.
+                                        ' Any error writing the ECS record is added to the
+                                        ' run's message for this SI, so the alert reports it.
                                         Try
                                             objECSTransactions = New bECSTransactions
                                             With objECSTransactions
@@ -606,6 +606,7 @@ Partial Public Class bStandingInstruction
                                                 .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                                             End With
                                         Catch ex As Exception
+                                            msgSB.Append("ECS entry not created: " & ex.Message & ".")
                                         Finally
                                             objECSTransactions = Nothing
                                         End Try
@@ -858,6 +859,19 @@ EndLoop:
                     If Not (IsDBNull(oRow("UnExecutionChg"))) AndAlso oRow("UnExecutionChg") <> 0 And intBMAcntNoExec <> 0 Then
                         ' The customer is debited first and the unexecution-charge account is
                         ' credited second. Each leg posts only if its account loads.
+                        objDailyTransactions.InitTrn()
+                        objDailyTransactions.FundsTrf = 0
+                        objDailyTransactions.TransactionCode = 0
+                        objDailyTransactions.TrnDate = ThisDate
+                        objDailyTransactions.Authorised = AuthorisedEnum.Authorised
+                        objDailyTransactions.AuthorisationTime = Now
+                        objDailyTransactions.AuthorisationNode = NodeID
+                        objDailyTransactions.EntryNode = NodeID
+                        objDailyTransactions.OperatorID = UserId
+                        objDailyTransactions.Supervisor = UserId
+                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
+                        objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
+                        objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
                         If objDailyTransactions.Accounts.GetRecord(oRow("DebitAcno"), Nothing, 0, 0, True, True) Then
                             objDailyTransactions.Amount = oRow("UnExecutionChg")
                             objDailyTransactions.AcNo = oRow("DebitAcno")
