@@ -222,8 +222,8 @@ Public Class bSupple
                 .VoucherTakenFrom = ModuleTypesEnum.TellerVoucher
                 .VoucherType = VoucherTypesEnum.DebitVoucher
                 .TrnProcessType = TransProcessEnum.OtherTransactions
-                .InsertUpdateRecord(DataUpdateEnum.Insert)
                 .TransactionCode = BranchCode
+                .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                 ' Read back after the insert so the next entry of the same row uses this scroll.
                 FritransBatch = .ScrollID
