@@ -122,7 +122,7 @@ Public Class bSuretyAccount
                 ' then set the recordset to a row added to the table.
                 GetRecord(mvarBranchCode, 0)
                 dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
 
             FillRs()
