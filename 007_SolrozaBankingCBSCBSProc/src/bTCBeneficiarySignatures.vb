@@ -161,7 +161,7 @@ Public Class bTCBeneficiarySignatures
     Private Sub FillProperties()
         Try
             With rsMain.Rows(0)
-                mvarAutoNo = IIf(IsDBNull(.Item("AutoNo")), DBNull.Value, .Item("AutoNo"))
+                mvarAutoNo = IIf(IsDBNull(.Item("AutoNo")), 0, .Item("AutoNo"))
                 mvarBeneficiaryCode = IIf(IsDBNull(.Item("BeneficiaryCode")), 0, .Item("BeneficiaryCode"))
                 mvarSign = IIf(IsDBNull(.Item("Sign")), Nothing, .Item("Sign"))
                 mvarPhoto = IIf(IsDBNull(.Item("Photo")), Nothing, .Item("Photo"))
