@@ -526,9 +526,9 @@ Public Class bTDODCControl
 
 
                 ' The property is a Short flag where 1 means set and any other value means not
-                ' set. It is turned into True/False for both the comparison and the logged new
-                ' value, while a null stored value counts as 0.
-                If IIf(IsDBNull(.Rows(0)("ODOnOtherFD")), 0, .Rows(0)("ODOnOtherFD")) <> IIf(ODOnOtherFD = 1, True, False) Then
+                ' set. It is compared with the stored value as written by FillRs and turned into
+                ' True/False only for the logged new value, while a null stored value counts as 0.
+                If IIf(IsDBNull(.Rows(0)("ODOnOtherFD")), 0, .Rows(0)("ODOnOtherFD")) <> ODOnOtherFD Then
                     objHist.AddChanges(9999, iBatchID, gsTableName, "ODOnOtherFD", _
                         IIf(IsDBNull(.Rows(0)("ODOnOtherFD")), 0, .Rows(0)("ODOnOtherFD")), "Old ODOnOtherFD:" & IIf(IsDBNull(.Rows(0)("ODOnOtherFD")), 0, .Rows(0)("ODOnOtherFD")), _
                         IIf(ODOnOtherFD = 1, True, False), "New ODOnOtherFD:" & IIf(ODOnOtherFD = 1, True, False), 0, 0, gdDate, _
@@ -537,7 +537,7 @@ Public Class bTDODCControl
                 End If
 
 
-                If IIf(IsDBNull(.Rows(0)("ODOnGovtSecurity")), 0, .Rows(0)("ODOnGovtSecurity")) <> IIf(ODOnGovtSecurity = 1, True, False) Then
+                If IIf(IsDBNull(.Rows(0)("ODOnGovtSecurity")), 0, .Rows(0)("ODOnGovtSecurity")) <> ODOnGovtSecurity Then
                     objHist.AddChanges(9999, iBatchID, gsTableName, "ODOnGovtSecurity", _
                         IIf(IsDBNull(.Rows(0)("ODOnGovtSecurity")), 0, .Rows(0)("ODOnGovtSecurity")), "Old ODOnGovtSecurity:" & IIf(IsDBNull(.Rows(0)("ODOnGovtSecurity")), 0, .Rows(0)("ODOnGovtSecurity")), _
                         IIf(ODOnGovtSecurity = 1, True, False), "New ODOnGovtSecurity:" & IIf(ODOnGovtSecurity = 1, True, False), 0, 0, gdDate, _
@@ -547,7 +547,7 @@ Public Class bTDODCControl
 
 
                 ' FinalAdjustment is compared as a number, while PrematureIntRate below is
-                ' compared as a True/False flag in the same way as ODOnOtherFD.
+                ' compared as stored and logged as a True/False flag in the same way as ODOnOtherFD.
                 If IIf(IsDBNull(.Rows(0)("FinalAdjustment")), 0, .Rows(0)("FinalAdjustment")) <> FinalAdjustment Then
                     objHist.AddChanges(9999, iBatchID, gsTableName, "FinalAdjustment", _
                         IIf(IsDBNull(.Rows(0)("FinalAdjustment")), 0, .Rows(0)("FinalAdjustment")), "Old FinalAdjustment:" & IIf(IsDBNull(.Rows(0)("FinalAdjustment")), 0, .Rows(0)("FinalAdjustment")), _
@@ -556,7 +556,7 @@ Public Class bTDODCControl
                     bFieldsUpdated = True
                 End If
 
-                If IIf(IsDBNull(.Rows(0)("PrematureIntRate")), 0, .Rows(0)("PrematureIntRate")) <> IIf(PrematureIntRate = 1, True, False) Then
+                If IIf(IsDBNull(.Rows(0)("PrematureIntRate")), 0, .Rows(0)("PrematureIntRate")) <> PrematureIntRate Then
                     objHist.AddChanges(9999, iBatchID, gsTableName, "PrematureIntRate", _
                         IIf(IsDBNull(.Rows(0)("PrematureIntRate")), 0, .Rows(0)("PrematureIntRate")), "Old PrematureIntRate:" & IIf(IsDBNull(.Rows(0)("PrematureIntRate")), 0, .Rows(0)("PrematureIntRate")), _
                         IIf(PrematureIntRate = 1, True, False), "New PrematureIntRate:" & IIf(PrematureIntRate = 1, True, False), 0, 0, gdDate, _
@@ -564,11 +564,10 @@ Public Class bTDODCControl
                     bFieldsUpdated = True
                 End If
 
-                ' The four instalment fields are compared only when the stored row has an
+                ' The four instalment fields are compared whether or not the stored row has an
                 ' instalment count. After a save with InstType 2 or with NoOfInstallments 0 that
-                ' column is null, so the next change to any of these four fields is saved without
-                ' a history entry.
-                If Not IsDBNull(.Rows(0)("NoOfInstallments")) Then
+                ' column is null and is compared as 0. The date flag is compared as stored (1 set,
+                ' else 0) and logged as True/False.
                     If IIf(IsDBNull(.Rows(0)("NoOfInstallments")), 0, .Rows(0)("NoOfInstallments")) <> NoOfInstallments Then
                         objHist.AddChanges(9999, iBatchID, gsTableName, "NoOfInstallments", _
                             IIf(IsDBNull(.Rows(0)("NoOfInstallments")), 0, .Rows(0)("NoOfInstallments")), "Old NoOfInstallments:" & IIf(IsDBNull(.Rows(0)("NoOfInstallments")), 0, .Rows(0)("NoOfInstallments")), _
@@ -594,7 +593,7 @@ Public Class bTDODCControl
                         bFieldsUpdated = True
                     End If
 
-                    If IIf(IsDBNull(.Rows(0)("InstDateAsMatDate")), 0, .Rows(0)("InstDateAsMatDate")) <> IIf(InstDateAsMatDate = 1, True, False) Then
+                    If IIf(IsDBNull(.Rows(0)("InstDateAsMatDate")), 0, .Rows(0)("InstDateAsMatDate")) <> IIf(InstDateAsMatDate = 1, 1, 0) Then
                         objHist.AddChanges(9999, iBatchID, gsTableName, "InstDateAsMatDate", _
                             IIf(IsDBNull(.Rows(0)("InstDateAsMatDate")), 0, .Rows(0)("InstDateAsMatDate")), "Old InstDateAsMatDate:" & IIf(IsDBNull(.Rows(0)("InstDateAsMatDate")), 0, .Rows(0)("InstDateAsMatDate")), _
                             IIf(InstDateAsMatDate = 1, True, False), "New InstDateAsMatDate:" & IIf(InstDateAsMatDate = 1, True, False), 0, 0, gdDate, _
@@ -602,7 +601,6 @@ Public Class bTDODCControl
                         bFieldsUpdated = True
                     End If
 
-                End If
             End With
 
 
