@@ -476,8 +476,8 @@ Public Class bTDSCorrectionQueue
             ' unchanged.
             dr("ProvisionDate") = IIf(IsNothing(ProvisionDate), DBNull.Value, ProvisionDate)
             dr("DepositAmount") = IIf(DepositAmount = 0, DBNull.Value, DepositAmount)
-            ' DepositDate, like TrnDate, is written without a Nothing check.
-            dr("DepositDate") = DepositDate
+            ' DepositDate, unlike TrnDate, is converted to DBNull when it was never assigned.
+            dr("DepositDate") = IIf(IsNothing(DepositDate), DBNull.Value, DepositDate)
             dr("InterestRate") = IIf(InterestRate = 0, DBNull.Value, InterestRate)
             dr("InterestAmount") = IIf(InterestAmount = 0, DBNull.Value, InterestAmount)
             dr("ITCode") = IIf(ITCode = 0, DBNull.Value, ITCode)
