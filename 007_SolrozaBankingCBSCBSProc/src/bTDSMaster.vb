@@ -1168,8 +1168,8 @@ Public Class bTDSMaster
                                 ' taken before rsTemp is overwritten with the queued figures; a
                                 ' negative result means the figure went down and is posted with
                                 ' the legs swapped.
-                                dblTDSDiff = .InterestAmount - InterestAmount
-                                dblTDSMatDiff = .TDSAmount - TDSAmount
+                                dblTDSDiff = .TDSAmount - TDSAmount
+                                dblTDSMatDiff = .TDSMaturityAmount - TDSMaturityAmount
                                 rsTemp.Rows(0).Item("InterestAmount") = .InterestAmount
                                 rsTemp.Rows(0).Item("TaxRate") = .TaxRate
                                 rsTemp.Rows(0).Item("TDSAmount") = .TDSAmount
@@ -1662,7 +1662,7 @@ ProcExit:
                             pMagneticAc = AcNo
                         End If
                     Else
-                        pMagneticAc = .TDSFromAcNo
+                        pMagneticAc = AcNo
                     End If
                     ' The closed-deposit statements run only after the deposit record update
                     ' succeeds. A failed update returns False before any voucher is written.
