@@ -263,6 +263,7 @@ Public Class bTellerCashLimit
                    DBNull.Value, CDbl(ExtraApproveLimit), 0, Nothing, Nothing)
 
             End With
+            RecordChanges = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RecordChanges", gModuleName)
         Finally
