@@ -382,15 +382,17 @@ Public Class bTerminals
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim blnSucess As Boolean
         Try
-            ' If there are no columns, nothing has been loaded yet, so the save is handled as an
-            ' insert even when the caller asked for an update. No change history is written on
-            ' this path.
+            ' If there are no columns, nothing has been loaded yet, so the row for Code is fetched
+            ' here. No change history is written on this path.
             If rsMain.Columns.Count <= 0 Or UpdateMode = DataUpdateEnum.Insert Then
                 rsMain = New DataTable
-                GetRecord(Code)
-                ' FillRs always writes to Rows(0), so a row must exist before it runs. GetRecord
-                ' supplies the column layout for that row.
-                rsMain.Rows.Add()
+                rsMain = objDB.GetRecord(Code, Nothing, False)
+                ' FillRs always writes to Rows(0), so a row must exist before it runs. The data
+                ' object supplies the column layout for that row. An update reuses an existing row;
+                ' an insert always adds a new row 0.
+                If rsMain.Rows.Count = 0 Or UpdateMode = DataUpdateEnum.Insert Then
+                    rsMain.Rows.InsertAt(rsMain.NewRow, 0)
+                End If
             Else
                 ' Without an operator id the update is saved with no change history, so nothing is
                 ' left for supervisor approval.
