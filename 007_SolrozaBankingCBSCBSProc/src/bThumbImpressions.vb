@@ -318,7 +318,7 @@ Public Class bThumbImpressions
                 mvarAuthorised = IIf(IsDBNull(.Item("Authorised")), 0, .Item("Authorised"))
                 mvarSupervisor = IIf(IsDBNull(.Item("Supervisor")), 0, .Item("Supervisor"))
                 mvarAuthoNode = IIf(IsDBNull(.Item("AuthoNode")), 0, .Item("AuthoNode"))
-                mvarAuthorisedDateTime = GetDateForDB(.Item("AuthorisedDateTime"))
+                mvarAuthorisedDateTime = GetDateFromDB(.Item("AuthorisedDateTime"))
                 mvarStatus = IIf(IsDBNull(.Item("Status")), 0, .Item("Status"))
                 mvarFINGERID = IIf(IsDBNull(.Item("FINGERID")), 0, .Item("FINGERID"))
                 ' When the column is NULL, the field keeps the image it held before, so an
