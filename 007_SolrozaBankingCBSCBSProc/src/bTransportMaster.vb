@@ -324,9 +324,8 @@ Public Class bTransportMaster
 
         Try
 
-            ' The result is True unless an exception is thrown, even when no record is found and
-            ' nothing is saved.
-            PassReject = True
+            ' The result is False when no record is found or the update is not saved.
+            PassReject = False
 
             If GetRecord(intTransNo, BrCode) = True Then
                 If intPassReject = TransactionPassRejectEnum.Pass Then
