@@ -268,7 +268,7 @@ Public Class bTrnAuctionEntry
 			With rsMain.Rows(0)
 				Auto = IIf(IsDBNull(.Item("Auto")), DBNull.Value, .Item("Auto"))
 				AuctionDate = IIf(IsDBNull(.Item("AuctionDate")), DBNull.Value, .Item("AuctionDate"))
-				AuctionNumber = IIf(IsDBNull(.Item("AuctionNumber")), DBNull.Value, .Item("AuctionNumber"))
+				AuctionNumber = IIf(IsDBNull(.Item("AuctionNumber")), 0, .Item("AuctionNumber"))
 				LicenseNumber = IIf(IsDBNull(.Item("LicenseNumber")), "", .Item("LicenseNumber"))
 				BidFormNumber = IIf(IsDBNull(.Item("BidFormNumber")), 0, .Item("BidFormNumber"))
 				Amount1 = IIf(IsDBNull(.Item("Amount1")), 0, .Item("Amount1"))
