@@ -249,11 +249,11 @@ Public Class bTrnAudit : Inherits BusinessCommon
     ''' </summary>
     Private Sub FillProperties()
         With rsMain
-            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate")), "", rsMain.Rows(0).Item("TrnDate"))
+            TrnDate = IIf(IsDBNull(rsMain.Rows(0).Item("TrnDate")), Date.MinValue, rsMain.Rows(0).Item("TrnDate"))
             Auto = IIf(IsDBNull(rsMain.Rows(0).Item("Auto")), 0, rsMain.Rows(0).Item("Auto"))
             AuditSrNo = IIf(IsDBNull(rsMain.Rows(0).Item("AuditSrNo")), 0, rsMain.Rows(0).Item("AuditSrNo"))
             Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
-            BusinessDate = IIf(IsDBNull(rsMain.Rows(0).Item("BusinessDate")), "", rsMain.Rows(0).Item("BusinessDate"))
+            BusinessDate = IIf(IsDBNull(rsMain.Rows(0).Item("BusinessDate")), Date.MinValue, rsMain.Rows(0).Item("BusinessDate"))
             OurAcType = IIf(IsDBNull(rsMain.Rows(0).Item("OurAcType")), 0, rsMain.Rows(0).Item("OurAcType"))
             OurAcNo = IIf(IsDBNull(rsMain.Rows(0).Item("OurAcNo")), 0, rsMain.Rows(0).Item("OurAcNo"))
             AcNo = IIf(IsDBNull(rsMain.Rows(0).Item("Acno")), "", rsMain.Rows(0).Item("Acno"))
@@ -275,8 +275,8 @@ Public Class bTrnAudit : Inherits BusinessCommon
         End With
     End Sub
     ''' <summary>
-    ''' Copies every property into row 0 only. After an add, the new row receives these values
-    ''' only when the table was empty before the add. With no rows, nothing is copied.
+    ''' Copies every property into row 0 only. After an add, the new row is inserted at row 0
+    ''' and receives these values. With no rows, nothing is copied.
     ''' </summary>
     Private Sub FillRs()
         If rsMain.Rows.Count > 0 Then
@@ -384,7 +384,7 @@ Public Class bTrnAudit : Inherits BusinessCommon
             ' Any mode other than enuAdd adds no row and writes over the existing row 0.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
             Call FillRs()
             ' The return value is whatever the data layer reports for the save.
