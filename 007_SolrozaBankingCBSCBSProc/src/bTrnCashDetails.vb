@@ -306,15 +306,15 @@ Public Class bTrnCashDetails
             oData = New CBSData.dTrnCashDetails
             ' Or evaluates both sides, which does no harm here because the enum test does not
             ' touch rsMain. In add mode, or when nothing has been loaded, the table is fetched
-            ' again for the current key so the new row gets its columns. The Boolean returned by
-            ' GetRecord is not checked.
+            ' again for the current key so the new row gets its columns. The row count of the
+            ' refetched table is not checked.
             If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' TrnDate is an Object converted to Date at run time, so it must hold a date here.
                 ' DBNull would make the conversion throw.
-                GetRecord(BranchCode, TrnDate, Auto_Renamed)
+                rsMain = oData.GetRecord(BranchCode, CDate(TrnDate), Auto_Renamed, "")
 
                 dr = rsMain.NewRow
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
             ' FillRs always writes row 0 of rsMain.
             FillRs()
@@ -335,7 +335,7 @@ Public Class bTrnCashDetails
         Dim oData As CBSData.dTrnCashDetails
         Try
             oData = New CBSData.dTrnCashDetails
-            Dim ReturnValue As Boolean = True
+            Dim ReturnValue As Boolean = False
 
             ' Get same day record
             rsMain = oData.GetRecordByTokenId(sTokenId, iBranchId, vTrnDate)
