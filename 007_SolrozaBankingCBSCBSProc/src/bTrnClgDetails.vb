@@ -253,9 +253,9 @@ Public Class bTrnClgDetails : Inherits Solroza.Banking.CBS.CBSProc.BusinessCommo
             If rsMain Is Nothing Or UpdateMode <> DataUpdateEnum.Update Then
                 ' AutoID 0 loads the table by BranchCode and TrnDate so a row with the right
                 ' columns can be added. TrnDate must convert to Date.
-                GetRecord(BranchCode, TrnDate, 0)
+                rsMain = myData.GetRecord(BranchCode, CDate(TrnDate), 0, "")
                 dr = rsMain.NewRow()
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             End If
             FillRs()
             ' Returns whatever the data layer reports for the save.
