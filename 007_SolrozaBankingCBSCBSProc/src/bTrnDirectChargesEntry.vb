@@ -18,7 +18,7 @@ Public Class bTrnDirectChargesEntry : Inherits BusinessCommon
     'local variables to hold property values
     Private mvarAuto As Integer
     Private mvarAcNo As Double
-    Private mvarAmount As Integer
+    Private mvarAmount As Double
     Private mvarChargesType As Integer
     Private mvarBranchCode As Integer
     Private mvarDailyAuto As Integer
