@@ -122,7 +122,7 @@ Public Class bTrnDirectChargesMst : Inherits BusinessCommon
 
             mvarAuto = dr.Item("Auto")
             mvarChargesNo = dr.Item("ChargesNo")
-            mvarCharges = CInt(dr.Item("Charges"))
+            mvarCharges = CStr(dr.Item("Charges"))
             mvarPLAcNo = dr.Item("PLAcNo")
             mvarOpr = dr.Item("Opr")
             mvarEntryTime = GetDateFromDB(dr.Item("EntryTime"))
