@@ -275,8 +275,8 @@ Partial Public Class bTrnFixedDeposit
             End If
 
             ' The new maturity date is counted from the original deposit date. When months are
-            ' given they replace the days, because both start from IntClosedate and do not add up.
-            ' For example, deposit date 01/01 with 10 days and 2 months gives 01/03, not 11/03.
+            ' given they are added on top of the days.
+            ' For example, deposit date 01/01 with 10 days and 2 months gives 11/03.
             If IsDBNull(NewPeriodDays) Or NewPeriodDays <= 0 Then
                 mEffDate = CDate(IntClosedate)
             Else
@@ -284,7 +284,7 @@ Partial Public Class bTrnFixedDeposit
             End If
             If IsDBNull(NewPeriodMonths) Or NewPeriodMonths <= 0 Then
             Else
-                mEffDate = DateAdd(DateInterval.Month, NewPeriodMonths, CDate(IntClosedate))
+                mEffDate = DateAdd(DateInterval.Month, NewPeriodMonths, CDate(mEffDate))
             End If
 
             ' The minimum period is measured from the original deposit date in the scheme's unit.
