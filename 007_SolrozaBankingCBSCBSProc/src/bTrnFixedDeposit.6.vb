@@ -349,8 +349,6 @@ Partial Public Class bTrnFixedDeposit
                 If ldtblTrnDailyTrn.Rows.Count = 0 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0119") & "|"
                     IsRDInstValidForReversal = False
-                Else
-                    IsRDInstValidForReversal = True
                 End If
             End If
 
