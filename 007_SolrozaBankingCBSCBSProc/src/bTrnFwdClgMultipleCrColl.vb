@@ -108,10 +108,13 @@ Public Class bTrnFwdClgMultipleCrColl
         Try
             dTrnFwdClgMulCrList = New Solroza.Banking.CBS.CBSData.dTrnForwardClgMultipleCredit
             Dim strList As String = GetStrings(dTrnFwdClgMulCrList.GetList(BranchID, lRecNo, vTrnDate), "^", "|")
-            ' An empty list skips FillCollection, so entries from an earlier load are kept.
+            ' An empty list skips FillCollection, so entries from an earlier load are removed here.
             If strList <> "" Then
                 FillCollection((BranchID), strList, (lRecNo), (vTrnDate))
+            Else
+                RemoveContents()
             End If
+            GetRecords = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecords", g_modName)
