@@ -228,6 +228,7 @@ Public Class bTrnLoanMurabaha : Inherits BusinessCommon
                 .Rows(0).Item("Status") = IIf(Status = 0, System.DBNull.Value, Status)
                 .Rows(0).Item("Authorised") = IIf(Authorised = 0, System.DBNull.Value, Authorised)
                 .Rows(0).Item("AuthoNode") = IIf(AuthoNode = 0, System.DBNull.Value, AuthoNode)
+                .Rows(0).Item("TDBatchNumber") = IIf(TDBatchNumber = 0, System.DBNull.Value, TDBatchNumber)
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRs", gmodulename)
