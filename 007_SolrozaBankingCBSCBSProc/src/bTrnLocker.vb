@@ -315,7 +315,7 @@ Public Class bTrnLocker
 
             mvarCurrencyAmount = IIf(IsDBNull(rsMain.Rows(0)("CurrencyAmount")), 0, rsMain.Rows(0)("CurrencyAmount"))
 
-            mvarParticulars = IIf(IsDBNull(rsMain.Rows(0)("Particulars")), 0, rsMain.Rows(0)("Particulars"))
+            mvarParticulars = IIf(IsDBNull(rsMain.Rows(0)("Particulars")), "", rsMain.Rows(0)("Particulars"))
 
             mvarPenalAmount = IIf(IsDBNull(rsMain.Rows(0)("PenalAmount")), 0, rsMain.Rows(0)("PenalAmount"))
 
@@ -360,13 +360,13 @@ Public Class bTrnLocker
 
             dr.Item("CurrencyCode") = IIf(mvarCurrencyCode = "", DBNull.Value, mvarCurrencyCode)
 
-            ' Unlike the other columns, these three are written as they are, so 0 stays 0 rather
+            ' Unlike the other columns, these two are written as they are, so 0 stays 0 rather
             ' than becoming null.
             dr.Item("CurrencyRate") = mvarCurrencyRate
 
             dr.Item("CurrencyAmount") = mvarCurrencyAmount
 
-            dr.Item("Particulars") = mvarParticulars
+            dr.Item("Particulars") = IIf(mvarParticulars = "", DBNull.Value, mvarParticulars)
 
             dr.Item("PenalAmount") = IIf(PenalAmount = 0, DBNull.Value, PenalAmount)
 
