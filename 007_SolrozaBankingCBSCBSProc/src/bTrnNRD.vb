@@ -66,6 +66,7 @@ Public Class bTrnNRD
           CurrencyRate = IIf(IsDBNull(rsMain.Rows(0).Item("CurrencyRate")), 0, rsMain.Rows(0).Item("CurrencyRate"))
           Opr = IIf(IsDBNull(rsMain.Rows(0).Item("Opr")), 0, rsMain.Rows(0).Item("Opr"))
           Spr = IIf(IsDBNull(rsMain.Rows(0).Item("Spr")), 0, rsMain.Rows(0).Item("Spr"))
+          Status = IIf(IsDBNull(rsMain.Rows(0).Item("Status")), 0, rsMain.Rows(0).Item("Status"))
           Authorised = IIf(IsDBNull(rsMain.Rows(0).Item("Authorised")), 0, rsMain.Rows(0).Item("Authorised"))
           Catch ex As Exception
               Throw LANVOVEXError(ex, "FillProperties", g_modName)
@@ -132,6 +133,7 @@ ErrorHandler:
     Dim UData As dTrnNRD
     Try
       UData = New dTrnNRD()
+      rsMain = UData.GetRecordByAuto(pAuto, pTrnDate, sQuery)
       If rsMain.Rows.Count = 0 Then
         GoTo ErrorHandler
       End If
@@ -187,9 +189,9 @@ ErrorHandler:
 
       Public Function IsValid() As Boolean
           Try
+        ErrorStr = ""
         If AcNo = 0 Then
-          ' This assigns rather than appends, so it replaces any text already in ErrorStr. The
-          ' later checks append to it.
+          ' The first message; the later checks append to it.
           ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0004") & "|"
         End If
 
@@ -211,7 +213,7 @@ ErrorHandler:
           ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "trn0539") & "|"
         End If
 
-        IsValid = True
+        IsValid = (ErrorStr = "")
           Catch ex As Exception
               Throw LANVOVEXError(ex, "IsValid", g_modName)
           End Try
