@@ -661,6 +661,7 @@ Public Class bTrnNormalAscii
                                 .TrnType = 3
                                 .Particulars = Dr.Item("Particulars") & ""
                                 .ChequeDate = Dr.Item("TrnDate")
+                                .ChequeNumber = IIf(IsDBNull(Dr.Item("ChequeNumber")), 0, Dr.Item("ChequeNumber"))
                                 'Call Find Base Type method of daily transactions
                                 AcType = .gBaseType(Dr.Item("Acno"))
                                 ' For base type 5 the account record is loaded and the single
@@ -739,11 +740,11 @@ Public Class bTrnNormalAscii
                                             IsSuccess = ObjUdailyTrans.GenerateLateIntVouchers_For_Advance(.TrnDate, .TrnAuto, .AcNo, .Amount, .BranchCode, .TrnDate, .OperatorID, .EntryNode, decInterest, .Amount)
                                             If IsSuccess Then
                                                 If decInterest <> 0 Then
-                                                    If mvarAmount > decInterest Then
-                                                        mvarAmount = mvarAmount - decInterest
+                                                    If .Amount > decInterest Then
+                                                        .Amount = .Amount - decInterest
                                                     Else
                                                         'Mark this as invalid cause it wpuld have 0 amt to trf to loan
-                                                        mvarStatus = 1
+                                                        Dr.Item("InValid") = 1
                                                     End If
                                                 End If
                                             End If
