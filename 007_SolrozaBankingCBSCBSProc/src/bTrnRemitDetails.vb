@@ -1123,7 +1123,7 @@ Public Class bTrnRemitDetails
         Try
             objTrnClearing = New Solroza.Banking.CBS.CBSData.dTrnRemitDetails
 
-            Return objTrnClearing.fGetRecordOnDDNoAndAmountForGrid(pBranchId, pDDAlpha, pDDNo, pDDDate, pRemitCancelType, pAmount, iPrintedNotPrinted, "")
+            Return objTrnClearing.fGetRecordOnDDNoAndAmountForGrid(pBranchId, pDDAlpha, pDDNo, pDDDate, pRemitCancelType, pAmount, iPrintedNotPrinted, sQuery)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "fGetRecordOnDDPONo", gModuleName)
         Finally
