@@ -289,7 +289,7 @@ Public Class bTrnSelectedBid
                 ' only decides which value is assigned.
                 Me.Auto = IIf(IsDBNull(.Item("Auto")), DBNull.Value, .Item("Auto"))
                 Me.AuctionDate = IIf(IsDBNull(.Item("AuctionDate")), DBNull.Value, .Item("AuctionDate"))
-                Me.AuctionNumber = IIf(IsDBNull(.Item("AuctionNumber")), DBNull.Value, .Item("AuctionNumber"))
+                Me.AuctionNumber = IIf(IsDBNull(.Item("AuctionNumber")), 0, .Item("AuctionNumber"))
                 ' On load, NULL columns become "" for the license, 0 for numbers and Nothing for
                 ' dates. FillRs writes empty and zero values back as NULL, so a row that was
                 ' loaded and saved unchanged keeps its NULLs.
