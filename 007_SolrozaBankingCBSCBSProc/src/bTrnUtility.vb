@@ -38,11 +38,11 @@ Partial Public Class bTrnUtility
     Private objDailyTransactions As uDailyTransactions
 
 
-    Public Property Charges() As Integer
+    Public Property Charges() As Double
         Get
             Charges = mvarCharges
         End Get
-        Set(ByVal Value As Integer)
+        Set(ByVal Value As Double)
             mvarCharges = Value
         End Set
     End Property
@@ -198,7 +198,7 @@ Partial Public Class bTrnUtility
                 Me.Valid = IIf(IsDBNull(.Rows(0).Item("Valid")) = True, 0, .Rows(0).Item("Valid"))
                 ' IsNumeric is False for DBNull, so a null charge reads as 0, the same as the
                 ' other numeric columns.
-                Me.Charges = IIf(IsNumeric(.Rows(0).Item("Charges")) = False, 0, .Rows(0).Item("Charges"))
+                mvarCharges = IIf(IsNumeric(.Rows(0).Item("Charges")) = False, 0, .Rows(0).Item("Charges"))
                 Me.PANNo = IIf(IsDBNull(.Rows(0).Item("PANNo")) = True, "", .Rows(0).Item("PANNo"))
                 Me.Add1 = IIf(IsDBNull(.Rows(0).Item("Add1")) = True, "", .Rows(0).Item("Add1"))
                 Me.add2 = IIf(IsDBNull(.Rows(0).Item("add2")) = True, "", .Rows(0).Item("add2"))
@@ -233,7 +233,7 @@ Partial Public Class bTrnUtility
                 .Rows(0).Item("RefNo") = IIf(Me.RefNo = "", System.DBNull.Value, Me.RefNo)
                 .Rows(0).Item("RefDate") = IIf(IsDateNull(Me.RefDate) = True, System.DBNull.Value, Me.RefDate)
                 .Rows(0).Item("Valid") = Me.Valid
-                .Rows(0).Item("Charges") = IIf(Me.Charges = 0, System.DBNull.Value, Me.Charges)
+                .Rows(0).Item("Charges") = IIf(mvarCharges = 0, System.DBNull.Value, mvarCharges)
                 .Rows(0).Item("PANNo") = IIf(Me.PANNo = "", System.DBNull.Value, Me.PANNo)
                 .Rows(0).Item("Add1") = IIf(Me.Add1 = "", System.DBNull.Value, Me.Add1)
                 .Rows(0).Item("add2") = IIf(Me.add2 = "", System.DBNull.Value, Me.add2)
