@@ -423,8 +423,8 @@ Public Class bTrnVatPayment
                         .CrDr = TransactionNatureEnum.Credit
                     End If
 
-                    ' When IsValid fails, nothing is inserted here and execution still continues
-                    ' to the account entry.
+                    ' When IsValid fails, nothing is inserted here and the function returns False
+                    ' before the account entry.
                     If .IsValid() = True Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
                             lgTrnauto = .TrnAuto
@@ -435,6 +435,8 @@ Public Class bTrnVatPayment
                         Else
                             Return False
                         End If
+                    Else
+                        Return False
                     End If
                 End If
             End With
@@ -452,7 +454,7 @@ Public Class bTrnVatPayment
                 .AcType = Me.gAccountType(.AcNo)
                 lgAcType.GetRecord(.AcType, Me.gAcCurrency(.AcNo))
 
-                .Amount = DailyTrans.Amount
+                .Amount = Me.PaymentAmount
                 If pIsPayByBCPO = True Then
                     .CrDr = TransactionNatureEnum.TransferCredit
                 Else
@@ -474,9 +476,9 @@ Public Class bTrnVatPayment
                     .TrnType = TransactionTypeEnum.Transfer
                 End If
                 If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
-                    Return False
-                Else
                     Return True
+                Else
+                    Return False
                 End If
             End With
         Catch ex As Exception
@@ -490,19 +492,22 @@ Public Class bTrnVatPayment
     ''' </summary>
     Public Function InsUpdPayToGov(ByVal pStartDate As Object, ByVal pEndDate As Object, ByVal branchCode As Integer) As Boolean
         Dim lgData As dTDSMaster
+        Dim lgPosted As Boolean
         Try
             lgData = New dTDSMaster
 
             ' PaymentMode 2 selects the BCPO path, which posts with the debit entry and the
             ' GovtChallan transaction type.
             If Me.PaymentMode = 2 Then
-                Me.PostAcEntryforVATGovPay(True)
+                lgPosted = Me.PostAcEntryforVATGovPay(True)
             Else
-                Me.PostAcEntryforVATGovPay(False)
+                lgPosted = Me.PostAcEntryforVATGovPay(False)
+            End If
+            If lgPosted = False Then
+                Return False
             End If
 
-            ' The result of PostAcEntryforVATGovPay is not checked, so this call runs whether or
-            ' not the posting succeeded.
+            ' This call runs only when PostAcEntryforVATGovPay succeeded.
             Return lgData.InsUpdForGov(pStartDate, pEndDate, Me.PaymentDate, Me.PaymentBank, _
                                        Me.PaymentBranch, Me.PaymentRemarks, _
                                        Me.PaymentOpr, Me.DailyAuto, 0, Me.PaymentMode, branchCode)
