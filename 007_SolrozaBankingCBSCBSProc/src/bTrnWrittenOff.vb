@@ -441,7 +441,7 @@ Partial Public Class bTrnWrittenOff
     Private Sub FillRs()
         Dim objFreeAuto As New dTrnWrittenOff
         With rsMain
-            .Rows(0).Item("Auto") = objFreeAuto.GetNextAutoID
+            If .Rows(0).RowState = DataRowState.Added Then .Rows(0).Item("Auto") = objFreeAuto.GetNextAutoID
             .Rows(0).Item("TrnDate") = TrnDate
             .Rows(0).Item("BranchCode") = IIf(BranchCode = 0, System.DBNull.Value, BranchCode)
             .Rows(0).Item("Acno") = IIf(AcNo = 0, System.DBNull.Value, AcNo)
@@ -745,8 +745,8 @@ Partial Public Class bTrnWrittenOff
                         .NumberOfInst = L_NoOfInst
                         .InstalmentAmount = L_NewInstAmt
                         .FirstInstDate = WorkingDate
-                        .NextInstDate = CDate(WorkingDate).AddDays(.InstFrequency)
-                        .LoanMaturityDate = DateAdd(DateInterval.Day, .InstFrequency * .NumberOfInst, CDate(.FirstInstDate))
+                        .NextInstDate = CDate(WorkingDate).AddDays(objLoan.InstFrequency)
+                        .LoanMaturityDate = DateAdd(DateInterval.Day, objLoan.InstFrequency * .NumberOfInst, CDate(.FirstInstDate))
                     Else
                         .Principle = objLoan.Principle
                         .NumberOfInst = objLoan.NumberOfInst
@@ -759,9 +759,9 @@ Partial Public Class bTrnWrittenOff
                     .InstFrequency = objLoan.InstFrequency
                     .LastDisbDate = objLoan.LastDisbDate
                     .LoanRepPattern = objLoan.LoanRepPattern
-                    .DueCharges = .DueCharges - Charges
-                    .DueInterest = .DueInterest - Interest
-                    .DueSilentInterest = .DueSilentInterest + Interest
+                    .DueCharges = objLoan.DueCharges - Charges
+                    .DueInterest = objLoan.DueInterest - Interest
+                    .DueSilentInterest = objLoan.DueSilentInterest + Interest
                     .InsertUpdateRecord(DataUpdateEnum.Insert)
 
                     If GetBankNature() <> 11 Then
