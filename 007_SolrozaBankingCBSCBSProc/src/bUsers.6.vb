@@ -440,6 +440,8 @@ Public Class bPortalInfo
             If rsMain.Rows.Count > 0 Then
                 With rsMain
                     code = IIf(IsDBNull(.Rows(0)("code")), 0, .Rows(0)("code"))
+                    ApplicationId = IIf(IsDBNull(.Rows(0)("ApplicationId")), 0, .Rows(0)("ApplicationId"))
+                    Status = IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status"))
                     BranchDetail = IIf(IsDBNull(.Rows(0)("BranchDetail")), "", .Rows(0)("BranchDetail"))
                     Remark = IIf(IsDBNull(.Rows(0)("Remark")), "", .Rows(0)("Remark"))
                 End With
@@ -454,6 +456,8 @@ Public Class bPortalInfo
             'A Row Should Be added in RecordSet Before Calling this Function
             If rsMain.Rows.Count > 0 Then
                 .Rows(0)("Code") = IIf(code = 0, DBNull.Value, code)
+                .Rows(0)("ApplicationId") = ApplicationId
+                .Rows(0)("Status") = Status
                 .Rows(0)("BranchDetail") = IIf(BranchDetail = "", DBNull.Value, BranchDetail)
                 .Rows(0)("Remark") = IIf(Remark = "", DBNull.Value, Remark)
             End If
