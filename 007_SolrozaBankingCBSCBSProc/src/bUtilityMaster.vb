@@ -194,9 +194,9 @@ Public Class bUtilityMaster
             If rsMain.Rows.Count <> 0 Then
                 FillProperties()
                 AccountName = gAccountName(Acno)
-                ' ChargesPLAcName is refreshed only for a positive number. Otherwise it keeps the
-                ' name from an earlier load.
-                If ChargesPLAcno > 0 Then ChargesPLAcName = gAccountName(ChargesPLAcno)
+                ' ChargesPLAcName is looked up only for a positive number. Otherwise it is set to an
+                ' empty name.
+                If ChargesPLAcno > 0 Then ChargesPLAcName = gAccountName(ChargesPLAcno) Else ChargesPLAcName = ""
                 ServiceTypeDescr = gStatisticsDescr(Enums.iEnumClass.spStatictics.UtilityServiceTypes, ServiceType)
 
                 Return True
