@@ -236,9 +236,9 @@ Public Class bWaiveCharges
                 .Item("Remarks") = IIf(Remarks = "", DBNull.Value, Remarks)
                 .Item("Opr") = IIf(Opr = 0, DBNull.Value, Opr)
                 .Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
-                .Item("Spr") = IIf(Opr = 0, DBNull.Value, Opr)
-                .Item("AuthoNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
-                .Item("Spr") = IIf(Opr = 0, DBNull.Value, Opr)
+                .Item("Spr") = IIf(Spr = 0, DBNull.Value, Spr)
+                .Item("AuthoNode") = IIf(AuthoNode = 0, DBNull.Value, AuthoNode)
+                .Item("Spr") = IIf(Spr = 0, DBNull.Value, Spr)
                 .Item("Status") = IIf(Status = 0, DBNull.Value, Status)
                 .Item("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             End With
