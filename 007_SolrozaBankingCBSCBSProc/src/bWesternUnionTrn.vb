@@ -465,6 +465,7 @@ Public Class bWesternUnionTrn
                 ' alone separates the two outcomes.
                 Authorised = 1
                 Status = 0
+                Spr = pSpr
                 ' Saves the row that was just loaded, in mode 2.
                 If Me.InsertUpdateRecord(2) Then
                     Pass = True
@@ -496,6 +497,7 @@ Public Class bWesternUnionTrn
             If GetRecordByDailyAutoNo(pCode, pTrnDate, pBranchCode) Then
                 Authorised = 1
                 Status = BusinessEnums.RecordStatus.Rejected
+                Spr = pSpr
                 If Me.InsertUpdateRecord(2) Then
                     Reject = True
                     Exit Function
