@@ -5,7 +5,7 @@ Imports System.Globalization
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Public Module basGen
     Private Const modName As String = "basGen"
-    Public Conn As OleDbConnection
+    <ThreadStatic()> Public Conn As OleDbConnection
     Private Const ERRORLOGFILE As String = "Error.log"
     Public gAdocnMain As Data.ConnectionState
     Private ConnectStr As String = ""
@@ -34,7 +34,7 @@ Public Module basGen
             End If
 
             If Conn Is Nothing Then Conn = New OleDb.OleDbConnection
-            ' Conn is one connection shared by every caller. An open one is closed here and
+            ' Conn is one connection per thread, shared by every caller on that thread. An open one is closed here and
             ' reopened, and each helper closes it in Finally. Do not call these helpers while
             ' another is still using Conn.
             If Conn.State = ConnectionState.Open Then Conn.Close()
@@ -103,9 +103,8 @@ Public Module basGen
         Try
             objdBankMaster.SaveErrorLogToData(0, EnumErrorLogType.ErrorLog, strClassName, strFunctionName, strLog, "", 0, "")
         Catch ex As Exception
-            ' If the database write fails, the text is appended to the dated file. No exception
-            ' leaves this method.
-            SaveErrorLog(strLog)
+            ' If the database write fails, the text is already in the dated file, written by the
+            ' caller. No exception leaves this method.
         Finally
             objdBankMaster = Nothing
         End Try
@@ -118,6 +117,7 @@ Public Module basGen
         ' Writing under this source needs it registered on the machine, or rights to register it.
         eventLog.Source = "LANVOVEX CoreBanking"
         eventLog.WriteEntry(strlog, EventLogEntryType.Error, 10011)
+        eventLog.Dispose()
         eventLog = Nothing
 
     End Sub
@@ -346,10 +346,10 @@ Public Module basGen
     Private Sub SaveErrorLog(ByVal strLog As String)
         Try
             Dim strFileName As String
-            ' Slashes are trimmed from both ends of ErrorLogPath before "\" is added. This gives
+            ' Slashes are trimmed from the end of ErrorLogPath before "\" is added. This gives
             ' <ErrorLogPath>\b<yyyyMMdd>.txt, one file per day. A missing key throws here and is
             ' ignored.
-            strFileName = (ConfigurationManager.AppSettings("ErrorLogPath").ToString).Trim("/"c, "\"c)
+            strFileName = (ConfigurationManager.AppSettings("ErrorLogPath").ToString).TrimEnd("/"c, "\"c)
             strFileName = strFileName & "\" & "b" & DateTime.Now.ToString("yyyyMMdd", New CultureInfo("en-US")) & ".txt"
             ' The en-US culture fixes the file-name digits and the 12-hour AM/PM stamp whatever
             ' the server culture is. Trailing blank lines separate entries.
