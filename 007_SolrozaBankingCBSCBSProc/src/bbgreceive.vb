@@ -476,7 +476,7 @@ Public Class bbgreceive
 	
 	''' <summary>
 	''' For UPDATE, FILLRS writes into row 0 of the table loaded by the last GetRecord, so the
-	''' record must be loaded first. For INSERT a new row is appended.
+	''' record must be loaded first. For INSERT a new row is added as row 0.
 	''' </summary>
 	Public Function InsertUpdateRecord(ByRef UpdateMode As EnumClass.DataUpdateEnum, _
             Optional ByVal blnByPassIsValid As Boolean = False) As Boolean
@@ -493,7 +493,7 @@ Public Class bbgreceive
 			End If
 			
 			If UpdateMode = EnumClass.DataUpdateEnum.INSERT Then
-				rsMain.Rows.Add(rsMain.NewRow)
+				rsMain.Rows.InsertAt(rsMain.NewRow, 0)
 			End If
 			
 			Call FILLRS()
@@ -581,7 +581,10 @@ Public Class bbgreceive
 		Try
 			PassReceive = False
 			If GetRecord(pAuto) = True Then
-				If Operator_renamed = pSupervisor Then
+				Dim intOldRecSupervisor As Integer = ReceiveSupervisor
+				Dim intOldRecAuthorised As Integer = ReceiveAuthorised
+				Dim intOldStatus As Integer = Status
+				If ReceiveOperator = pSupervisor Then
 					ErrorStr =GetBusinessMessage(BusinessResource.CommonResource, "Msg0397")
 					PassReceive = False
 					Exit Function
@@ -593,7 +596,15 @@ Public Class bbgreceive
 				' when CancelDate is NULL, so a cancelled guarantee is passed without postings.
 				If InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATE, True) Then
 					If IsDBNull(CancelDate) Then
-						If GenerateVoucherForPartyCredit() Then
+						If GenerateVoucherForPartyCredit() = False Then
+							If GetRecord(pAuto) = True Then
+								ReceiveSupervisor = intOldRecSupervisor
+								ReceiveAuthorised = intOldRecAuthorised
+								Status = intOldStatus
+								Call InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATE, True)
+							End If
+							PassReceive = False
+							Exit Function
 						End If
 					End If
 					PassReceive = True
