@@ -380,7 +380,7 @@ Public Class bcashflowparameter
                 ' data.
                 Auto = IIf(IsDBNull(.Rows(0).Item("Auto")), 0, .Rows(0).Item("Auto"))
                 Code = IIf(IsDBNull(.Rows(0).Item("Code")), 0, .Rows(0).Item("Code"))
-                Description = IIf(IsDBNull(.Rows(0).Item("Description")), 0, .Rows(0).Item("Description"))
+                Description = IIf(IsDBNull(.Rows(0).Item("Description")), "", .Rows(0).Item("Description"))
                 CodeType = IIf(IsDBNull(.Rows(0).Item("CodeType")), 0, .Rows(0).Item("CodeType"))
                 January = IIf(IsDBNull(.Rows(0).Item("January")), 0, .Rows(0).Item("January"))
                 February = IIf(IsDBNull(.Rows(0).Item("February")), 0, .Rows(0).Item("February"))
@@ -433,6 +433,7 @@ Public Class bcashflowparameter
             With rsMain
                 .Rows(0).Item("Auto") = Auto
                 .Rows(0).Item("Code") = Code
+                .Rows(0).Item("Description") = Description
                 .Rows(0).Item("CodeType") = CodeType
                 .Rows(0).Item("January") = January
                 .Rows(0).Item("February") = February
@@ -511,9 +512,10 @@ Public Class bcashflowparameter
             ' GetRecord is the one NewRow takes its columns from.
             If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain = New DataTable
-                GetRecord(Auto)
+                rsMain = objData.GetRecord(Auto, Nothing)
             End If
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             Else
@@ -594,7 +596,7 @@ Public Class bcashflowparameter
                     "Old CodeType : " & GetShortValue(rsMain.Rows(0).Item("CodeType")), _
                     Me.CodeType, _
                     "New CodeType: " & Me.CodeType, _
-                    Me.CodeType, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.CodeType, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 ' Decimal equality ignores trailing zeros. A stored 12.50 against a property of
@@ -606,7 +608,7 @@ Public Class bcashflowparameter
                     "Old January : " & GetDecimalValue(rsMain.Rows(0).Item("January")), _
                     Me.January, _
                     "New January: " & Me.January, _
-                    Me.January, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.January, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("February")) <> Me.February Then
@@ -616,7 +618,7 @@ Public Class bcashflowparameter
                     "Old February : " & GetDecimalValue(rsMain.Rows(0).Item("February")), _
                     Me.February, _
                     "New February: " & Me.February, _
-                    Me.February, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.February, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("March")) <> Me.March Then
@@ -626,7 +628,7 @@ Public Class bcashflowparameter
                     "Old March : " & GetDecimalValue(rsMain.Rows(0).Item("March")), _
                     Me.March, _
                     "New March: " & Me.March, _
-                    Me.March, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.March, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("April")) <> Me.April Then
@@ -636,7 +638,7 @@ Public Class bcashflowparameter
                     "Old April : " & GetDecimalValue(rsMain.Rows(0).Item("April")), _
                     Me.April, _
                     "New April: " & Me.April, _
-                    Me.April, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.April, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("May")) <> Me.May Then
@@ -646,7 +648,7 @@ Public Class bcashflowparameter
                     "Old May : " & GetDecimalValue(rsMain.Rows(0).Item("May")), _
                     Me.May, _
                     "New May: " & Me.May, _
-                    Me.May, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.May, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("June")) <> Me.June Then
@@ -656,7 +658,7 @@ Public Class bcashflowparameter
                     "Old June : " & GetDecimalValue(rsMain.Rows(0).Item("June")), _
                     Me.June, _
                     "New June: " & Me.June, _
-                    Me.June, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.June, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("July")) <> Me.July Then
@@ -666,7 +668,7 @@ Public Class bcashflowparameter
                     "Old July : " & GetDecimalValue(rsMain.Rows(0).Item("July")), _
                     Me.July, _
                     "New July: " & Me.July, _
-                    Me.July, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.July, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("August")) <> Me.August Then
@@ -676,7 +678,7 @@ Public Class bcashflowparameter
                     "Old August : " & GetDecimalValue(rsMain.Rows(0).Item("August")), _
                     Me.August, _
                     "New August: " & Me.August, _
-                    Me.August, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.August, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("September")) <> Me.September Then
@@ -686,7 +688,7 @@ Public Class bcashflowparameter
                     "Old September : " & GetDecimalValue(rsMain.Rows(0).Item("September")), _
                     Me.September, _
                     "New September: " & Me.September, _
-                    Me.September, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.September, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
 
@@ -697,7 +699,7 @@ Public Class bcashflowparameter
                     "Old October : " & GetDecimalValue(rsMain.Rows(0).Item("October")), _
                     Me.October, _
                     "New October: " & Me.October, _
-                    Me.October, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.October, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("November")) <> Me.November Then
@@ -707,7 +709,7 @@ Public Class bcashflowparameter
                     "Old November : " & GetDecimalValue(rsMain.Rows(0).Item("November")), _
                     Me.November, _
                     "New November: " & Me.November, _
-                    Me.November, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.November, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("December")) <> Me.December Then
@@ -717,7 +719,7 @@ Public Class bcashflowparameter
                     "Old December : " & GetDecimalValue(rsMain.Rows(0).Item("December")), _
                     Me.December, _
                     "New December: " & Me.December, _
-                    Me.December, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.December, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 ' Exact Double comparison. Any difference in the stored value, however small,
@@ -729,7 +731,7 @@ Public Class bcashflowparameter
                     "Old Account1 : " & GetDoubleValue(rsMain.Rows(0).Item("Account1")), _
                     Me.Account1, _
                     "New Account1: " & Me.Account1, _
-                    Me.Account1, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Account1, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDoubleValue(rsMain.Rows(0).Item("Account2")) <> Me.Account2 Then
@@ -739,7 +741,7 @@ Public Class bcashflowparameter
                     "Old Account2 : " & GetDoubleValue(rsMain.Rows(0).Item("Account2")), _
                     Me.Account2, _
                     "New Account2: " & Me.Account2, _
-                    Me.Account2, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Account2, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDoubleValue(rsMain.Rows(0).Item("Account3")) <> Me.Account3 Then
@@ -749,7 +751,7 @@ Public Class bcashflowparameter
                     "Old Account3 : " & GetDoubleValue(rsMain.Rows(0).Item("Account3")), _
                     Me.Account3, _
                     "New Account3: " & Me.Account3, _
-                    Me.Account3, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Account3, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDoubleValue(rsMain.Rows(0).Item("Account4")) <> Me.Account4 Then
@@ -759,7 +761,7 @@ Public Class bcashflowparameter
                     "Old Account4 : " & GetDoubleValue(rsMain.Rows(0).Item("Account4")), _
                     Me.Account4, _
                     "New Account4: " & Me.Account4, _
-                    Me.Account4, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Account4, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDoubleValue(rsMain.Rows(0).Item("Account5")) <> Me.Account5 Then
@@ -769,7 +771,7 @@ Public Class bcashflowparameter
                     "Old Account5 : " & GetDoubleValue(rsMain.Rows(0).Item("Account5")), _
                     Me.Account5, _
                     "New Account5: " & Me.Account5, _
-                    Me.Account5, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Account5, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 ' Compared as a whole number. The stored value is widened, and the property is
@@ -781,7 +783,7 @@ Public Class bcashflowparameter
                     "Old ReceiptPayment : " & GetShortValue(rsMain.Rows(0).Item("ReceiptPayment")), _
                     Me.ReceiptPayment, _
                     "New ReceiptPayment: " & Me.ReceiptPayment, _
-                    Me.ReceiptPayment, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.ReceiptPayment, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 ' The Amt columns follow the same Decimal comparison as the month columns. Each
@@ -793,7 +795,7 @@ Public Class bcashflowparameter
                     "Old JanuaryAmt : " & GetDecimalValue(rsMain.Rows(0).Item("JanuaryAmt")), _
                     Me.JanuaryAmt, _
                     "New JanuaryAmt: " & Me.JanuaryAmt, _
-                    Me.JanuaryAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.JanuaryAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("FebruaryAmt")) <> Me.FebruaryAmt Then
@@ -803,7 +805,7 @@ Public Class bcashflowparameter
                     "Old FebruaryAmt : " & GetDecimalValue(rsMain.Rows(0).Item("FebruaryAmt")), _
                     Me.FebruaryAmt, _
                     "New FebruaryAmt: " & Me.FebruaryAmt, _
-                    Me.FebruaryAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.FebruaryAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
 
@@ -814,7 +816,7 @@ Public Class bcashflowparameter
                     "Old MarchAmt : " & GetDecimalValue(rsMain.Rows(0).Item("MarchAmt")), _
                     Me.MarchAmt, _
                     "New MarchAmt: " & Me.MarchAmt, _
-                    Me.MarchAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.MarchAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("AprilAmt")) <> Me.AprilAmt Then
@@ -824,7 +826,7 @@ Public Class bcashflowparameter
                     "Old AprilAmt : " & GetDecimalValue(rsMain.Rows(0).Item("AprilAmt")), _
                     Me.AprilAmt, _
                     "New AprilAmt: " & Me.AprilAmt, _
-                    Me.AprilAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.AprilAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("MayAmt")) <> Me.MayAmt Then
@@ -834,7 +836,7 @@ Public Class bcashflowparameter
                     "Old MayAmt : " & GetDecimalValue(rsMain.Rows(0).Item("MayAmt")), _
                     Me.MayAmt, _
                     "New MayAmt: " & Me.MayAmt, _
-                    Me.MayAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.MayAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("JuneAmt")) <> Me.JuneAmt Then
@@ -844,7 +846,7 @@ Public Class bcashflowparameter
                     "Old JuneAmt : " & GetDecimalValue(rsMain.Rows(0).Item("JuneAmt")), _
                     Me.JuneAmt, _
                     "New JuneAmt: " & Me.JuneAmt, _
-                    Me.JuneAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.JuneAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("JulyAmt")) <> Me.JulyAmt Then
@@ -854,7 +856,7 @@ Public Class bcashflowparameter
                     "Old JulyAmt : " & GetDecimalValue(rsMain.Rows(0).Item("JulyAmt")), _
                     Me.JulyAmt, _
                     "New JulyAmt: " & Me.JulyAmt, _
-                    Me.JulyAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.JulyAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("AugustAmt")) <> Me.AugustAmt Then
@@ -864,7 +866,7 @@ Public Class bcashflowparameter
                     "Old AugustAmt : " & GetDecimalValue(rsMain.Rows(0).Item("AugustAmt")), _
                     Me.AugustAmt, _
                     "New AugustAmt: " & Me.AugustAmt, _
-                    Me.AugustAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.AugustAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("SeptemberAmt")) <> Me.SeptemberAmt Then
@@ -874,7 +876,7 @@ Public Class bcashflowparameter
                     "Old SeptemberAmt : " & GetDecimalValue(rsMain.Rows(0).Item("SeptemberAmt")), _
                     Me.SeptemberAmt, _
                     "New SeptemberAmt: " & Me.SeptemberAmt, _
-                    Me.SeptemberAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.SeptemberAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("OctoberAmt")) <> Me.OctoberAmt Then
@@ -884,7 +886,7 @@ Public Class bcashflowparameter
                     "Old OctoberAmt : " & GetDecimalValue(rsMain.Rows(0).Item("OctoberAmt")), _
                     Me.OctoberAmt, _
                     "New OctoberAmt: " & Me.OctoberAmt, _
-                    Me.OctoberAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.OctoberAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("NovemberAmt")) <> Me.NovemberAmt Then
@@ -894,7 +896,7 @@ Public Class bcashflowparameter
                     "Old NovemberAmt : " & GetDecimalValue(rsMain.Rows(0).Item("NovemberAmt")), _
                     Me.NovemberAmt, _
                     "New NovemberAmt: " & Me.NovemberAmt, _
-                    Me.NovemberAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.NovemberAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
 
                 If GetDecimalValue(rsMain.Rows(0).Item("DecemberAmt")) <> Me.DecemberAmt Then
@@ -904,7 +906,7 @@ Public Class bcashflowparameter
                     "Old DecemberAmt : " & GetDecimalValue(rsMain.Rows(0).Item("DecemberAmt")), _
                     Me.DecemberAmt, _
                     "New DecemberAmt: " & Me.DecemberAmt, _
-                    Me.DecemberAmt, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.DecemberAmt, 0.0, Nothing, Nothing)
+                    Me.Code, 0, dtCurDate, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Me.Code, 0.0, Nothing, Nothing)
                 End If
             End With
         Catch ex As Exception
