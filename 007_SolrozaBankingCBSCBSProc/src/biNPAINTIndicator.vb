@@ -275,7 +275,7 @@ Public Class biNPAINTIndicator
                 End If
                 ' A correction logs one history entry naming the new account type, not one entry
                 ' per field.
-                ADDChangeHistory(9999, "iNPAIntIndicator", "AcType", CStr(AcType), "New AcType " & CStr(AcType), AcType, 0, CorrectedOpr, CorrectedOpr, MDL_PARAMETERS, CorrectedNode, AcType, Nothing, Nothing, Nothing)
+                ADDChangeHistory(CorrectedBranchCode, "iNPAIntIndicator", "AcType", CStr(AcType), "New AcType " & CStr(AcType), AcType, 0, CorrectedOpr, CorrectedOpr, MDL_PARAMETERS, CorrectedNode, AcType, Nothing, Nothing, Nothing)
             End If
             objSaving = Nothing
             Exit Function
