@@ -136,6 +136,7 @@ Public Class biNPAReason
                 rsMain.Rows.Add(dr)
             End If
 
+    If rsMain.Rows.Count = 0 Then Return False
     FillRs()
     ret = obj.InsertUpdateRecord(rsMain)
     obj = Nothing
