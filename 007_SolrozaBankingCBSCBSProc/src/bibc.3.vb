@@ -105,11 +105,11 @@ Partial Public Class bibc
 							.Rows(0)("LcNo") = IIf(LcNo = 0, DBNull.Value, LcNo)
 						End If
 						.Rows(0)("PartyReturnDate") = IIf(IsDateNull(PartyReturnDate), DBNull.Value, PartyReturnDate)
-						.Rows(0)("Condition6") = IIf(condition1 = "", DBNull.Value, condition6)
-						.Rows(0)("Condition7") = IIf(condition2 = "", DBNull.Value, condition7)
-						.Rows(0)("Condition8") = IIf(condition3 = "", DBNull.Value, condition8)
-						.Rows(0)("Condition9") = IIf(condition4 = "", DBNull.Value, condition9)
-						.Rows(0)("Condition10") = IIf(condition5 = "", DBNull.Value, condition10)
+						.Rows(0)("Condition6") = IIf(condition6 = "", DBNull.Value, condition6)
+						.Rows(0)("Condition7") = IIf(condition7 = "", DBNull.Value, condition7)
+						.Rows(0)("Condition8") = IIf(condition8 = "", DBNull.Value, condition8)
+						.Rows(0)("Condition9") = IIf(condition9 = "", DBNull.Value, condition9)
+						.Rows(0)("Condition10") = IIf(condition10 = "", DBNull.Value, condition10)
 						.Rows(0)("FormC") = IIf(FormCRequired = 0, DBNull.Value, FormCRequired)
 						' Service-tax details are copied unchanged, with no null mapping.
 						.Rows(0)("CommSerTaxInfo") = CommSerTaxInfo
