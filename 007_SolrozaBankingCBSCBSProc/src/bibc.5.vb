@@ -118,7 +118,7 @@ Partial Public Class bibc
                     If Acno <> 0 Then
                         With mBookData
                             If .GetRecord(Acno) Then
-                                If mBookData.IsValidAccount() Then ErrorStr = ErrorStr & mBookData.ErrorStr
+                                If Not mBookData.IsValidAccount() Then ErrorStr = ErrorStr & mBookData.ErrorStr : pValidate = False : Exit Function
                             End If
                         End With
                     End If
@@ -284,7 +284,7 @@ Partial Public Class bibc
                         .Acno = mLocalAcno
                         .Particulars = "Inward Bills Rec " & recchqddnumber & "CrDr = " & mInnerIBCData.CrDr & " Gl Collection Ac - " & mLocalAcno
                     Else
-                        .Acno = Acno
+                        .Acno = If(recchequeby = 1, mLocalAcno, Acno)
                         If recchequeby = 2 Then
                             ' Clearing entries carry the receipt key as
                             ' BranchCode@ibctype@ibcnumber@ibcyear, e.g. 12@1@345@7, in place of
