@@ -89,7 +89,8 @@ Partial Public Class bibc
     End Sub
     ''' <summary>
     ''' Variant of GenerateChargesVouchers that nets the rebate off the commission, posts cash
-    ''' clearing as cash credits, and works out the commission tax info at run time.
+    ''' clearing as cash credits, and works out the commission tax info at run time. Only the
+    ''' income credits are posted: the receipt entries already carry the amount net of these charges.
     ''' </summary>
     Private Sub GenerateChargesVouchersAUCB(ByVal pDebitAcNo As Long, ByVal pCommPLAc As Long, ByVal pPostagePLAc As Long, ByVal pWorkingDate As Date, ByVal pScrollId As Integer, ByVal pTDBatchId As Integer)
         Dim lSerTaxInfoStr As String = String.Empty
@@ -177,7 +178,7 @@ Partial Public Class bibc
                     Dim objChargecalc As New bChargeCalc
                     Call objChargecalc.GetRunTimeChgForPatternSubPattern(pDebitAcNo, EnumClass.ChargesTypeEnum.IBCPostage, Me.recpostagepattern, Me.PostageSubPattern, 0, Me.billamount, 0, 0, False, False, Me.recpostage, 0, "", lSerTaxInfoStr, 0, False, 0, 0)
 
-                    .ServiceTaxVoucherInfo = PostSerTaxInfo
+                    .ServiceTaxVoucherInfo = lSerTaxInfoStr
                     .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
                 End With
             End If
