@@ -250,8 +250,8 @@ Partial Public Class bibc : Inherits BusinessCommon
     Const vcStatusEntry As Short = 0
     ''' <summary>
     ''' Each step and its authorisation form a pair, with the authorise code one higher: entry 0 and
-    ''' 1, party cheque received 2 and 3, acceptance 4 and 5, return 6 and 7. No constant here takes
-    ''' 8.
+    ''' 1, party cheque received 2 and 3, acceptance 4 and 5, return 6 and 7, cancel 8 and
+    ''' 9.
     ''' </summary>
     Const vcSTATUSENTRYAUTHORISE As Short = 1
     Const vcSTATUSPARTYCHQREC As Short = 2
@@ -260,7 +260,7 @@ Partial Public Class bibc : Inherits BusinessCommon
     Const vcSTATUSACCEPTCHQAUTHORISE As Short = 5
     Const vcSTATUSRETURN As Short = 6
     Const vcSTATUSRETURNAUTHORISE As Short = 7
-    Const vcStatusCancel As Short = 9
+    Const vcStatusCancel As Short = 8
     Const vcSTATUSCANCELAUTHORISE As Short = 9
 
     ''' <summary>
