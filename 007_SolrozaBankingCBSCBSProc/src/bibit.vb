@@ -842,9 +842,8 @@ lblMod:
             rsTemp = New DataTable
             mds = New dIBIT
             mds = New dIBIT
-            ' The result is whatever IsValid returns. An amount mismatch only adds Msg0844 to
-            ' ErrorStr, without a "|" separator, so callers must check ErrorStr as well as the
-            ' result.
+            ' The result starts as what IsValid returns. An amount mismatch sets it to False and
+            ' adds Msg0844 to ErrorStr, without a "|" separator.
             ResponseValid = IsValid()
 
 
@@ -854,6 +853,7 @@ lblMod:
             rsTemp = mds.GetRecord(RefBranch, IBITCode, _
                         VB6.Format(IBITdate, "YYYY"), Number, Nothing)
             If Amount <> rsTemp.Rows(0).Item("Amount") Then
+                ResponseValid = False
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0844")
             End If
 
@@ -942,9 +942,9 @@ Skiplbl:
             ' above 4 or Ind other than 2 is neither passed nor rejected, and the result is False.
             If GetRecord(pnBranchCode, pnIBITCode, pnIBITYear, pnIBITNo, Enums.EnumClass.IBITOrgRespEnum.Issue_Dr_Local) Then
                 ' Authorised is set to 1 for both pass and reject, and the supervisor number is
-                ' recorded in IssueOperator. Status 1 or 9 is what tells the two outcomes apart.
+                ' recorded in IssueSupervisor. Status 1 or 9 is what tells the two outcomes apart.
                 Authorised = 1
-                IssueOperator = pnSpr
+                IssueSupervisor = pnSpr
 
                 ' A pass/reject value other than Pass or Reject saves nothing and returns False.
                 If pntPassReject = Enums.EnumClass.TransactionPassRejectEnum.Pass Then
