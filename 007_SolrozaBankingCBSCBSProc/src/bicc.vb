@@ -1680,6 +1680,7 @@ Public Class bicc
                                 ' resource message.
                                 ErrorStr = ErrorStr & "Balance Short(" & varAmount & ")"
                                 pacc = Nothing
+                                Return False
                             End If
                         End If
                     End If
@@ -1812,13 +1813,12 @@ Public Class bicc
                         ' fAddInOCCRecTable left in curSendExchange and curSendPostage are
                         ' copied back in between.
                         Call GetRecord(Me.BranchCode, Me.iccType, Me.ICCNumber, Me.ICCYear)
-                        ' remtamount is worked out here from the postage and adjustment that
-                        ' GetRecord just loaded. The two assignments below replace those
-                        ' properties only after that.
-                        Call UpdateRemitDetails()
-                        Call FillRs()
+                        ' remtamount is worked out here from the postage and adjustment
+                        ' copied back by the two assignments just before it.
                         Me.RemtAdjustment = Me.curSendExchange
                         Me.RemtPostage = Me.curSendPostage
+                        Call UpdateRemitDetails()
+                        Call FillRs()
                         Me.isChqRemitted = 1
                         ' FillRs picks its columns by OperationType. It is switched to
                         ' ICCRemittanceEntry for this one fill so the remittance columns, the
@@ -1875,7 +1875,6 @@ Public Class bicc
 
 
         Dim paccount As New bAccounts
-        Dim pChqBook As New bChequeBook
 
 
         CheckChqDDNumber = True
@@ -1887,7 +1886,7 @@ Public Class bicc
                 ' The lookup is done on the shared mChequeBook, which keeps the located book
                 ' after the call.
                 If mChequeBook.GetRecordForTransaction(pBranchCode, pAccountNumber, CInt(pchqddnumber), pChqDDAlpha) Then
-                    If pChqBook.Indicator = EnumClass.ChequeBookIndicatorEnum.Cancelled Then
+                    If mChequeBook.Indicator = EnumClass.ChequeBookIndicatorEnum.Cancelled Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0116") & vcRECORDDELIMITER & GetBusinessMessage(BusinessResource.TransResource, "Trn0117") & vcRECORDDELIMITER  'Cheque number cancelled / Cheque number is already cancelled
                         Return False
                     End If
@@ -2851,7 +2850,7 @@ EndP:
         Dim IccData As New dICC
         Try
             IccData = New dICC
-            GetRecordForMultipeEntry = IccData.GetRecordForMultipeEntry(pBranchCode, pBillsType, pYear, Nothing)
+            GetRecordForMultipeEntry = IccData.GetRecordForMultipeEntry(pBranchCode, pBillsType, pYear, sQuery)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecordForMultipeEntry", g_modName)
         Finally
@@ -2962,7 +2961,7 @@ EndP:
                     Call ics.GenerateICCRealiseAlerts(BranchCode, iccType, ICCNumber, ICCYear, nodenumber, Operator_Renamed)
                     ics = Nothing
                 End If
-                Return True
+                Return ICCRealizationForNotLocalClearing
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ICCRealizationForNotLocalClearing", g_modName)
