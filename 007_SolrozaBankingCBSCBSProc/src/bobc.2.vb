@@ -149,7 +149,7 @@ Partial Public Class bobc
             Me.CancelOperator = CInt(IIf(IsDBNull(rsMain.Rows(0).Item("canceloperator")), 0, rsMain.Rows(0).Item("canceloperator")))
             Me.CancelSupervisor = CInt(IIf(IsDBNull(rsMain.Rows(0).Item("cancelsupervisor")), 0, rsMain.Rows(0).Item("cancelsupervisor")))
             Me.cancelnode = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("cancelnode")), 0, rsMain.Rows(0).Item("cancelnode")))
-            Me.CancelDate = IIf(IsDBNull(rsMain.Rows(0).Item("canceldate")), 0, rsMain.Rows(0).Item("canceldate"))
+            Me.CancelDate = IIf(IsDBNull(rsMain.Rows(0).Item("canceldate")), DBNull.Value, rsMain.Rows(0).Item("canceldate"))
             Me.yourreference = CStr(IIf(IsDBNull(rsMain.Rows(0).Item("yourreference")), "", rsMain.Rows(0).Item("yourreference")))
             Me.VoucherNo = CInt(IIf(IsDBNull(rsMain.Rows(0).Item("voucherno")), 0, rsMain.Rows(0).Item("voucherno")))
             Me.dind = CShort(IIf(IsDBNull(rsMain.Rows(0).Item("dind")), 0, rsMain.Rows(0).Item("dind")))
