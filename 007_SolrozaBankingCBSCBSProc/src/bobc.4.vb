@@ -310,7 +310,7 @@ Partial Public Class bobc
                     Exit Function
                 End If
                 ' Only the editing operation runs IsValid on this path.
-                If EntryAuthorised = True Then
+                If EntryAuthorised = 1 Then
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0779") & vbNewLine
                 End If
             ElseIf OperationType = EnOBCOperationType.Purchase Then
