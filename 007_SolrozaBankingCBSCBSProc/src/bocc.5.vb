@@ -116,7 +116,7 @@ Partial Public Class bocc
                     BaseType = .BaseType
                 Else
 
-                    ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1168")
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1168") & vbCrLf
                     IsValid = False
                 End If
             End With
@@ -128,9 +128,9 @@ Partial Public Class bocc
             If CDate(lWorkingDate) <> CDate(occdate) Then
             End If
 
-            ' fIsAcNoValid appends its own messages on failure. It adds none when the account's
+            ' fIsAcNoValid appends its own messages on failure, including when the account's
             ' base type is outside 1 to 5.
-            If Acno = 0 Then
+            If Acno <= 0 Then
 
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1108") & vbCrLf
             ElseIf fIsAcNoValid(Acno, False) Then
@@ -499,7 +499,7 @@ Partial Public Class bocc
     End Function
     ''' <summary>
     ''' Non-positive numbers are valid only when pNullAsValid is set. Existing valid accounts pass
-    ''' only for base types 1 to 5, and other types get no message.
+    ''' only for base types 1 to 5, and other types get a message.
     ''' </summary>
     Private Function fIsAcNoValid(ByVal pAcNo As Double, Optional ByRef pNullAsValid As Boolean = False) As Boolean
         Dim lAccounts As bAccounts
@@ -525,6 +525,7 @@ Partial Public Class bocc
                                 fIsAcNoValid = True
 
                             Case Else
+                                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1109") & vbCrLf
                                 fIsAcNoValid = False
 
                         End Select
@@ -615,13 +616,13 @@ Partial Public Class bocc
                 ' one already purchased.
                 If OperationType = EnumClass.EnOCCOperationType.Authorisation Then
                     If Not IsDBNull(lRes.Rows(0)("entryauthorised")) AndAlso lRes.Rows(0)("entryauthorised") = 1 Then
-                        ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1187")
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1187") & vbCrLf
 
                         fValidateForBaseType2 = False
                     End If
                 Else
                     If Not IsDBNull(lRes.Rows(0)("ispurchased")) AndAlso lRes.Rows(0)("ispurchased") = 1 Then
-                        ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg1188")
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1188") & vbCrLf
 
                         fValidateForBaseType2 = False
                     End If
