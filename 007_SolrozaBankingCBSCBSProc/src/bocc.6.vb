@@ -42,7 +42,7 @@ Partial Public Class bocc
                 .CrDr = 2
                 .Amount = occamount
                 .Acno = lBill.GlNo
-                If mAccounts.GetRecord(Acno, Nothing, 0, 0, True, True) Then
+                If mAccounts.GetRecord(.Acno, Nothing, 0, 0, True, True) Then
                     .Particulars = "LCP Direct voucher"
                     .LedgerNumber = mAccounts.Ledger
                 End If
@@ -152,6 +152,9 @@ Partial Public Class bocc
                         fCreateReceiveTransaction = False
                     End If
                 Else
+                    ' Not checked here: the receive built above has no batch bill and no entry node,
+                    ' so its IsValid refuses every bankers cheque (the insert in bOCC.4 also goes on
+                    ' whatever this returns).
                     fCreateReceiveTransaction = True
                     ErrorStr = ErrorStr & .ErrorStr
                 End If
