@@ -114,7 +114,7 @@ Public Class breturnreason
                 .Rows(0).Item("LangId") = IIf(strCulture = "", System.DBNull.Value, strCulture)
                 ' A subpatternNo that is blank or only whitespace is stored as DBNull. For
                 ' reasonhead only an exact empty string is.
-                .Rows(0).Item("subpatternNo") = IIf(subpatternNo.Trim = "", System.DBNull.Value, subpatternNo)
+                .Rows(0).Item("subpatternNo") = IIf((subpatternNo & "").Trim = "", System.DBNull.Value, subpatternNo)
             End With
 
         Catch ex As Exception
