@@ -201,6 +201,7 @@ Public Class bSimpleInterestMaster
             dr = rsMain.Rows(0)
             ' NULL numbers become 0, NULL dates stay DBNull.Value, and a NULL Particular becomes
             ' "". Option Strict Off converts each value to the property's type.
+            Auto = IIf(IsDBNull(dr("Auto")), 0, dr("Auto"))
             Acno = IIf(IsDBNull(dr("Acno")), 0, dr("Acno"))
             IntApplyDate = IIf(IsDBNull(dr("IntApplyDate")), System.DBNull.Value, dr("IntApplyDate"))
             IntNature = IIf(IsDBNull(dr("IntNature")), 0, dr("IntNature"))
@@ -225,7 +226,8 @@ Public Class bSimpleInterestMaster
     Private Sub FillRs()
         Try
             dr = rsMain.Rows(0)
-            ' A zero in any numeric field, or an empty Particular, is saved as NULL rather than 0,
+            dr("Auto") = Auto
+            ' A zero in any numeric field other than Auto, or an empty Particular, is saved as NULL rather than 0,
             ' and FillProperties reads NULL back as 0 or "". Round trips therefore keep the
             ' values, but a stored 0 never reaches the table.
             dr("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
@@ -309,9 +311,9 @@ Public Class bSimpleInterestMaster
             'Updating Main table
             If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads rsMain through the data class so the new row gets that table's columns.
-                ' Auto is passed to a ByRef Int16 parameter, so Option Strict Off converts it
-                ' here.
-                GetRecord(Auto)
+                ' Any row that comes back is cleared, so only the added row is saved.
+                rsMain = objData.GetRecord(Auto, Nothing)
+                rsMain.Clear()
                 dr = rsMain.NewRow
                 rsMain.Rows.Add(dr)
 
