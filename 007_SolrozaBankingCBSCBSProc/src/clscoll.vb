@@ -234,8 +234,8 @@ Public Class bSecurityNature
             ' A non-zero row count counts as True. When no row is found, the properties keep their
             ' earlier values and the result stays False.
             If rsMain.Rows.Count Then
-                OldCode = Code
                 FillProperties()
+                OldCode = Code
                 GetRecord = True
             End If
 
@@ -316,6 +316,7 @@ Public Class bSecurityNature
             dbdSecurityNature = New dSecurityNature
 
             IsValid = True
+            ErrorStr = ""
 
             If Code = 0 Then
                 IsValid = False
@@ -329,7 +330,7 @@ Public Class bSecurityNature
 
             If DisplayCode = "" Then
                 IsValid = False
-                ErrorStr = "Please Enter DisplayCode"
+                ErrorStr = ErrorStr & "Please Enter DisplayCode" & "|"
             End If
 
             If intAddEdit = Enums.EnumClass.AcAddEditEnum.Add Then
