@@ -280,22 +280,23 @@ Module prtDataProcess
             If SubRs.Rows.Count > 0 Then
                 icount = 0
                 For Each Row In SubRs.Rows
+                    icount = icount + 1
                     If icount - 1 = GuarRow Then
                         ' IndField picks the surety field: 1 number, 2 name, 3 to 5 address lines,
                         ' 6 city. Any other value leaves the result empty.
                         Select Case IndField
                             Case 1
-                                getgurantee = CStr(Row(0)("SURNO").Value)
+                                getgurantee = CStr(Row("SURNO"))
                             Case 2
-                                getgurantee = CStr(Row(0)("SURNAME").Value)
+                                getgurantee = CStr(Row("SURNAME"))
                             Case 3
-                                getgurantee = CStr(Row(0)("SURADD1").Value)
+                                getgurantee = CStr(Row("SURADD1"))
                             Case 4
-                                getgurantee = CStr(Row(0)("SURADD2").Value)
+                                getgurantee = CStr(Row("SURADD2"))
                             Case 5
-                                getgurantee = CStr(Row(0)("SURADD3").Value)
+                                getgurantee = CStr(Row("SURADD3"))
                             Case 6
-                                getgurantee = CStr(Row(0)("SURCITY").Value)
+                                getgurantee = CStr(Row("SURCITY"))
                         End Select
                     End If
                 Next
@@ -338,7 +339,7 @@ Module prtDataProcess
             ' Entries are separated by spaces and each entry's fields by ^. The fourth field,
             ' Reader(3), is the name, and Jno counts from 1.
             J = Split(mBusinessCommon.GetStrings(mJointNames.GetList(AcNo, Nothing), "|", "|"), " ")
-            If UBound(J) <= Jno Then
+            If Jno - 1 <= UBound(J) Then
                 Reader = Split(J(Jno - 1), "^")
                 GetJointName = Reader(3)
             End If
