@@ -57,7 +57,7 @@ Partial Public Class uCleringTransactions
             Else
                 ' An unknown account type or currency always fails this check.
                 isTrnValidForFirstEntry = False
-                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0310")
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0310") & "|"
             End If
             objAccTyp = Nothing
         Catch ex As Exception
