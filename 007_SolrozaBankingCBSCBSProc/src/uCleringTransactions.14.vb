@@ -368,9 +368,8 @@ Partial Public Class uCleringTransactions
                     objLoanDetails.DueInterest = objLoanDetails.DueInterest + (iCharges) + (dInts)
                     objLoanDetails.DuePenal = objLoanDetails.DuePenal + ePenal + Com
 
-                    ' Uses the full decCurrentInt and decExCurrentInt passed in, not the Com and
-                    ' dInts actually taken, and leaves NPA interest out.
-                    lblnAmtForCom = ePenal + iCharges + aCharges + lblnAmtForInsurance + decCurrentInt + decExCurrentInt
+                    ' Uses the Com and dInts actually taken, and leaves NPA interest out.
+                    lblnAmtForCom = ePenal + iCharges + aCharges + lblnAmtForInsurance + dInts + Com
 
                     ' lblnAmtForPenalInt holds LoanRecPrinciple, lblnAmtForCharges holds
                     ' LoanRecInterest and lblnAmtForNPAInt holds LoanRecCharges. A DBNull column
@@ -414,9 +413,10 @@ Partial Public Class uCleringTransactions
                         End If
                     End If
                     ' A positive principal no larger than the step becomes 0; otherwise the step
-                    ' is subtracted. This branch reads rsLoan directly, without the DBNull default
-                    ' used above.
+                    ' is subtracted. This branch reads rsLoan directly, after setting a DBNull
+                    ' principal to 0.
                     If GetBankNature = BankNatureEnum.BuildingSocietyBank Then
+                        If IsDBNull(rsLoan("LoanRecPrinciple")) Then rsLoan("LoanRecPrinciple") = 0
                         If ((rsLoan("LoanRecPrinciple") > 0) And (rsLoan("LoanRecPrinciple") <= ePenal)) Then
                             rsLoan("LoanRecPrinciple") = 0
                         Else
