@@ -468,8 +468,9 @@ Partial Public Class uCleringTransactions
                 cocc.InsertUpdateRecord(DataUpdateEnum.Update)
 
 
+            Else
+                GenerateLCPVoucher = False
             End If
-            GenerateLCPVoucher = False
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GenerateLCPVoucher", g_modName)
         Finally
@@ -537,8 +538,9 @@ Partial Public Class uCleringTransactions
 
 
                 End With
+            Else
+                GenerateLCPVoucherReturn = False
             End If
-            GenerateLCPVoucherReturn = False
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GenerateLCPVoucherReturn", g_modName)
         Finally
