@@ -211,7 +211,7 @@ Partial Public Class uCleringTransactions
                 decMaxAuthority = CDec(objPassingLevel(CrDr, False))
 
                 If decTrnAmount > decMaxAuthority Then
-                    ErrorStr &= String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), "|")
+                    ErrorStr &= String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), decMaxAuthority) + "|"
                     PassTrnForMultipleSlipClg = False
                     Exit Function
                 End If
@@ -227,7 +227,12 @@ Partial Public Class uCleringTransactions
                     End If
 
                     blnAuthority = objTrans.UpdateShadowValuesInLoan(1, mvarAcNo, mvarLoanRecPrinciple, mvarLoanRecInterest, mvarLoanRecCharges, mvarLoanRecPenal)
-                    blnPass = MarkUsedAmountInDisbSchd(1) 'Mark Used amount in Disb Schedule
+                    If blnAuthority Then blnPass = MarkUsedAmountInDisbSchd(1) 'Mark Used amount in Disb Schedule
+                    If Not (blnAuthority And blnPass) Then
+                        PassTrnForMultipleSlipClg = False
+                        ErrorStr &= String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0267"), mvarAuto) + "|"
+                        Exit Function
+                    End If
 
                     ' Copies the properties back into the row first, so the authorisation columns
                     ' written after it take precedence.
@@ -540,11 +545,11 @@ Partial Public Class uCleringTransactions
 
                     ' For a receivable party debit, the type is forced to the interest effect type
                     ' after the Debit/Credit choice above. External or receivable-credit natures
-                    ' also get a further offset of 2.
+                    ' get the source nature plus 2, so the offset is applied only once.
                     If blnIsReceivablePartyDebit = True Then
                         .TrnType = TransactionTypeEnum.Int_On_Deposit_Effect
                         If pObjDaily("crdr") = TransactionNatureEnum.External Or pObjDaily("crdr") = TransactionNatureEnum.AccountReceivableCredit Then
-                            .CrDr += 2
+                            .CrDr = pObjDaily("crdr") + 2
                         End If
                     End If
 
