@@ -47,6 +47,8 @@ Partial Public Class uCleringTransactions
                 Dim rowLoanTable As DataRow = j.Current
 
                 InstallmentType = GetLoanInstallmentType(rowLoanTable("AcNo"))
+                DebitIntTillDate = 0
+                DebitPenalIntTillDate = 0
 
                 ' Interest up to the working date is applied only when the loan applies interest
                 ' at transaction and is either not EMI based or EMI based with installment type 1.
