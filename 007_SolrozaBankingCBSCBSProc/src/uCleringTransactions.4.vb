@@ -178,11 +178,6 @@ Partial Public Class uCleringTransactions
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0235") & "|"
                     isValidGeneral = False
                 End If
-                If (IsDBNull(Me.ChequeDate) OrElse IsDate(Me.ChequeDate) = False) Then
-                    '27/07/2010
-                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0235") & "|"
-                    isValidGeneral = False
-                End If
 
                 If IsDate(Me.ChequeDate) Then
                     ' The cheque may not be dated after the branch's clearing presentation date. A
