@@ -194,7 +194,7 @@ Partial Public Class uCleringTransactions
             ' grade, currency and CrDr.
             Success = oPLevel.GetRecord(lngUsersPLevel, lngBranchGrade, mvarCurrencyCode)
             If Me.Amount > CDec(oPLevel.PassingLimit(CShort(Me.CrDr))) Then
-                ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), "|") & "|"
+                ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), CDec(oPLevel.PassingLimit(CShort(Me.CrDr)))) & "|"
                 PassTrn = False
                 GoTo ErrorLine
             End If
@@ -230,11 +230,12 @@ Partial Public Class uCleringTransactions
                 If Me.VoucherType = VoucherTypesEnum.Paid_Loan Then
 
                     Success = objTrans.UpdateShadowValuesInLoan(1, Me.mvarAcNo, Me.mvarLoanRecPrinciple, Me.mvarLoanRecInterest, Me.mvarLoanRecCharges, Me.mvarLoanRecPenal)
-                    Success = MarkUsedAmountInDisbSchd(1)
+                    If Success Then Success = MarkUsedAmountInDisbSchd(1)
                 End If
-                PassTrn = True
-                ' The loan recovery amounts are zeroed after a successful pass, so a later call on
-                ' this instance cannot reuse them.
+                PassTrn = Success
+                If Not Success Then ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0267"), mvarAuto) & "|"
+                ' The loan recovery amounts are zeroed once the voucher row is saved, so a later
+                ' call on this instance cannot reuse them.
                 Me.mvarLoanRecCharges = 0
                 Me.mvarLoanRecPenal = 0
                 Me.mvarLoanRecPrinciple = 0
@@ -356,8 +357,9 @@ ErrorLine:
         Dim lgworkingdate As Object
         Try
             ' The result starts as True, so the method returns True when no type is posted.
-            ' Otherwise it reflects only the last insert.
+            ' Otherwise it is False when any insert fails.
             Dim blnDone As Boolean = True
+            Dim blnAllDone As Boolean = True
 
             If objDlyPost Is Nothing Then objDlyPost = New uDailyTransactions
 
@@ -434,6 +436,7 @@ ErrorLine:
 
                                 .TrnProcessType = 5
                                 blnDone = .InsertUpdateRecord(1)
+                                If Not blnDone Then blnAllDone = False
                                 lngAuto = .Auto_Renamed
                                 If blnDone Then
                                     strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0270"), iCount, vTotClgChg(iCount), vTotClgAmt(iCount))
@@ -450,7 +453,7 @@ ErrorLine:
 
 
 
-            Generate_GL_Voucher = blnDone
+            Generate_GL_Voucher = blnAllDone
 
             rsBP = Nothing
             cities = Nothing
