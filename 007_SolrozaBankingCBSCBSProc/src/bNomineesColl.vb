@@ -152,8 +152,9 @@ Public Class bNomineesColl
             For intI = 0 To UBound(vLines)
                 vElements = Split(vLines(intI), "^")
                 ' Each record needs at least 17 "^"-separated fields, or the indexing raises.
-                ' Field 11 is never read. Val turns a non-numeric field into 0.
-                bAns = Add(vElements(0), Val(vElements(1)), Val(vElements(2)), vElements(3), vElements(4), vElements(5), vElements(6), Val(vElements(7)), Val(vElements(8)), Val(vElements(9)), Val(vElements(10)), Val(vElements(12)), vElements(13), Val(vElements(14)), vElements(15), Val(vElements(16)))
+                ' Field 11 is never read. Val turns a non-numeric field into 0; the phone
+                ' number (field 14) is kept as text.
+                bAns = Add(vElements(0), Val(vElements(1)), Val(vElements(2)), vElements(3), vElements(4), vElements(5), vElements(6), Val(vElements(7)), Val(vElements(8)), Val(vElements(9)), Val(vElements(10)), Val(vElements(12)), vElements(13), vElements(14), vElements(15), Val(vElements(16)))
             Next
         Catch e As Exception
             Throw LANVOVEXError(e, "FillCollection", g_modName)
@@ -209,9 +210,9 @@ Public Class bNomineesColl
                         oNominees.GetRecord(.Item(lngCnt).BranchCode, .Item(lngCnt).Auto_Renamed)
                         ' Existing rows are matched to the reloaded stored rows by position, not
                         ' by Auto_Renamed, so this collection must keep the order that GetRecords
-                        ' produced. Only Name, Relation, BirthDate, Status and Percentage decide
-                        ' whether a row is rewritten.
-                        If Not (.Item(lngCnt).Name.ToString = oNomineesColl.Item(lngCnt).Name And .Item(lngCnt).Relation.ToString = oNomineesColl.Item(lngCnt).Relation And .Item(lngCnt).BirthDate.ToString = oNomineesColl.Item(lngCnt).BirthDate.ToString) Or .Item(lngCnt).Status <> oNomineesColl.Item(lngCnt).Status Or .Item(lngCnt).Percentage <> oNomineesColl.Item(lngCnt).Percentage Then
+                        ' produced. Name, Relation, BirthDate, Status, Percentage, Address1,
+                        ' PhoneNo, NomineeCustNo and AuthoPerson decide whether a row is rewritten.
+                        If Not (.Item(lngCnt).Name.ToString = oNomineesColl.Item(lngCnt).Name And .Item(lngCnt).Relation.ToString = oNomineesColl.Item(lngCnt).Relation And .Item(lngCnt).BirthDate.ToString = oNomineesColl.Item(lngCnt).BirthDate.ToString) Or .Item(lngCnt).Status <> oNomineesColl.Item(lngCnt).Status Or .Item(lngCnt).Percentage <> oNomineesColl.Item(lngCnt).Percentage Or .Item(lngCnt).Address1 <> oNomineesColl.Item(lngCnt).Address1 Or .Item(lngCnt).PhoneNo <> oNomineesColl.Item(lngCnt).PhoneNo Or .Item(lngCnt).NomineeCustNo <> oNomineesColl.Item(lngCnt).NomineeCustNo Or .Item(lngCnt).AuthoPerson <> oNomineesColl.Item(lngCnt).AuthoPerson Then
                             oNominees.Auto_Renamed = .Item(lngCnt).Auto_Renamed
                             oNominees.BranchCode = .Item(lngCnt).BranchCode
                             oNominees.Acno = .Item(lngCnt).Acno
@@ -245,15 +246,16 @@ Public Class bNomineesColl
                                 End If
 
                                 If .Item(lngCnt).Status <> oNomineesColl.Item(lngCnt).Status Then
-                                    ' The description text is fixed whatever the two status values
-                                    ' are. Only the raw old and new values record the actual
-                                    ' change.
-                                    oChngHst.AddChanges(.Item(lngCnt).BranchCode, lngChangeNo, "Nominees", "Status", CStr(oNomineesColl.Item(lngCnt).Status), "Old Status : Active", .Item(lngCnt).Status, "New Status Deleted ", .Item(lngCnt).Acno, .Item(lngCnt).DepositNumber, lngWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, oNominees.Auto_Renamed, 0, EnumClass.AccountOpeningProcessEnum.AcMembers, Nothing)
+                                    ' The descriptions carry the actual old and new status values.
+                                    oChngHst.AddChanges(.Item(lngCnt).BranchCode, lngChangeNo, "Nominees", "Status", CStr(oNomineesColl.Item(lngCnt).Status), "Old Status : " & CStr(oNomineesColl.Item(lngCnt).Status), .Item(lngCnt).Status, "New Status : " & CStr(.Item(lngCnt).Status), .Item(lngCnt).Acno, .Item(lngCnt).DepositNumber, lngWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, oNominees.Auto_Renamed, 0, EnumClass.AccountOpeningProcessEnum.AcMembers, Nothing)
                                 End If
 
-                                ' Address1 and PhoneNo are audited only when one of the fields in
-                                ' the outer test has also changed, since this block runs only
-                                ' inside that test.
+                                If .Item(lngCnt).Percentage <> oNomineesColl.Item(lngCnt).Percentage Then
+                                    oChngHst.AddChanges(.Item(lngCnt).BranchCode, lngChangeNo, "Nominees", "Percentage", CStr(oNomineesColl.Item(lngCnt).Percentage), "Old Percentage : " & CStr(oNomineesColl.Item(lngCnt).Percentage), CStr(.Item(lngCnt).Percentage), "New Percentage : " & CStr(.Item(lngCnt).Percentage), .Item(lngCnt).Acno, .Item(lngCnt).DepositNumber, lngWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, oNominees.Auto_Renamed, 0, EnumClass.AccountOpeningProcessEnum.AcMembers, Nothing)
+                                End If
+
+                                ' Address1 and PhoneNo are audited when they differ from the
+                                ' stored row.
                                 If .Item(lngCnt).Address1 <> oNomineesColl.Item(lngCnt).Address1 Then
                                     oChngHst.AddChanges(.Item(lngCnt).BranchCode, lngChangeNo, "Nominees", "Address1", oNomineesColl.Item(lngCnt).Address1, "Old Address1 " & oNomineesColl.Item(lngCnt).Address1, .Item(lngCnt).Address1, CStr("New Address1 " & .Item(lngCnt).Address1), .Item(lngCnt).Acno, .Item(lngCnt).DepositNumber, lngWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, oNominees.Auto_Renamed, 0, EnumClass.AccountOpeningProcessEnum.AcMembers, Nothing)
                                 End If
