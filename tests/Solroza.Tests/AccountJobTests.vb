@@ -95,6 +95,27 @@ Public Class AccountJobTests
         Assert.Equal({names.GetFieldCode("AccountMaster", "SignatoriesMemo")}, hist.Rows.Cast(Of DataRow).Select(Function(r) CShort(r("FieldCode"))).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub ANomineesAddressAndPhoneEditsAreSaved()
+        Client.Run(AddressOf NomineeEditScenario)
+    End Sub
+
+    ' The nominee of an opened account corrected for its address and phone alone (a phone with a
+    ' leading zero and separators), then read back as stored.
+    Private Shared Sub NomineeEditScenario()
+        Dim ac As bAccounts = OpenSb(NewCustomer(1001, "LATA MENON", customerType:=1), "LATA MENON", 0)
+        Dim edit As New bAccounts
+        Assert.True(edit.GetRecord(ac.AcNo))
+        Assert.True(edit.GetNomineesRecords(EnumClass.AccountGetOptionsEnum.AccountGetAuthorise, ac.AcNo, 0))
+        edit.Nominees.Item(1).Address1 = "12 MG ROAD"
+        edit.Nominees.Item(1).PhoneNo = "080-2345 6789"
+        Assert.True(edit.SaveNominees(EnumClass.AcAddEditEnum.Modify), edit.ErrorStr)
+        Dim back As New bAccounts
+        Assert.True(back.GetNomineesRecords(EnumClass.AccountGetOptionsEnum.AccountGetAuthorise, ac.AcNo, 0))
+        Assert.Equal("12 MG ROAD", back.Nominees.Item(1).Address1)
+        Assert.Equal("080-2345 6789", back.Nominees.Item(1).PhoneNo)
+    End Sub
+
     Friend Shared Function OpenSb(ByVal custNo As Integer, ByVal name As String, ByVal jointCustNo As Integer) As bAccounts
         Dim ac As New bAccounts
         ac.NewAccountInitialise()
