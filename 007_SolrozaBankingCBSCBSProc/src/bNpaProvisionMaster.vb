@@ -236,6 +236,8 @@ Public Class bNpaProvisionMaster
 
     Private Sub FillRs()
 
+        If rsMain.Rows.Count = 0 Then dr = rsMain.NewRow() Else dr = rsMain.Rows(0)
+
         With rsMain
             dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
 
@@ -275,6 +277,8 @@ Public Class bNpaProvisionMaster
             dr("Supervisor") = IIf(Supervisor = 0, System.DBNull.Value, Supervisor)
 
         End With
+
+        If dr.RowState = DataRowState.Detached Then rsMain.Rows.Add(dr)
 
     End Sub
 
