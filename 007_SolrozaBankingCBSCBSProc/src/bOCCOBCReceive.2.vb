@@ -260,7 +260,7 @@ Partial Public Class bOCCOBCReceive
 
                 ElseIf ReceiveBy = EnumClass.ReceiveByEnum.Clearing Then
 
-                    InsertUpdateRecord = fExecAdvClr(operDate)
+                    If InsertUpdateRecord = True Then InsertUpdateRecord = fExecAdvClr(operDate)
                     If InsertUpdateRecord = True Then
                         InsertUpdateRecord = fMarkOCCOBCRecAuthorised(BranchCode, BatchNo, operDate, False, False, False)
                     End If
