@@ -83,7 +83,7 @@ Partial Public Class bOCCOBCReceive
                 If IsDateNull(ChequeDate) Then
                     lValid = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1215") & vbCrLf
-                ElseIf DateAdd(DateInterval.Day, 180, ChequeDate) < lWorkingDate Then
+                ElseIf lRetVal AndAlso DateAdd(DateInterval.Day, 180, ChequeDate) < lWorkingDate Then
                     lValid = False
                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg1216") & vbCrLf
                 End If
