@@ -140,7 +140,6 @@ Partial Public Class bOCCOBCReceive
                     vBillNo = vColRecBatch.Item(vCurrentIndex).number
                     vBillYear = vColRecBatch.Item(vCurrentIndex).receiveyear
 
-                    fValidateBatchBillNos = True
                     For vIndex = 1 To vCount
                         ' The item is not compared with itself. A repeated pair is reported
                         ' once from each side, so it adds two messages.
