@@ -192,6 +192,34 @@ Public Class BillsJobTests
         Assert.Equal(CInt(EnumClass.OBCStatus.OBCStatusRealised), CInt(done.Rows(0)("status")))
     End Sub
 
+    <Fact>
+    Public Sub AReceiveBatchReadsBackItsReturnedBill()
+        Client.Run(AddressOf ReturnedBillScenario)
+    End Sub
+
+    ' A receive batch (number 9922) holding one bill returned with return code 3 and return charges of
+    ' 12.75, as the receive screen saves it: opened again, the batch's bill is still returned, with its
+    ' code and its charges to the paisa.
+    Private Shared Sub ReturnedBillScenario()
+        Dim data As New dOCCOBCReceive
+        Dim saved As DataTable = data.GetList(Br, 9922)
+        If saved.Rows.Count = 0 Then
+            Dim row As DataRow = saved.NewRow
+            row("BatchNo") = 9922 : row("ReceiveBy") = 0 : row("ReceiveDate") = WorkingDate : row("BaseType") = 5
+            row("BranchCode") = Br : row("BillType") = 1 : row("OccObcNo") = 1 : row("ReceiveYear") = Year(WorkingDate)
+            row("OCCAmount") = 5000D : row("CreditAmount") = 5000D : row("Returned") = 1 : row("ReturnCode") = 3
+            row("ReturnCharges") = 12.75D : row("ReceiveAmount") = 0D : row("Status") = 0 : row("GLAccount") = 999
+            saved.Rows.Add(row)
+            Assert.True(data.InsertUpdateRecord(saved))
+        End If
+        Dim rec As New bOCCOBCReceive
+        Assert.True(rec.GetRecord(Br, 9922), rec.ErrorStr)
+        Assert.Equal(1S, rec.vColRecBatch.Count)
+        Assert.Equal(1, rec.vColRecBatch.Item(1).Returned)
+        Assert.Equal(3L, rec.vColRecBatch.Item(1).ReturnCode)
+        Assert.Equal(12.75, rec.vColRecBatch.Item(1).ReturnCharges)
+    End Sub
+
     ' The receive screen: proceeds of one bill collected by branch 1001, advised today.
     Private Shared Function NewReceipt(ByVal control As bBillsControl, ByVal number As Integer, ByVal year As Short, ByVal amount As Decimal) As bOCCOBCReceive
         Dim rec As New bOCCOBCReceive With {.OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveAdd, .BranchCode = Br,
