@@ -209,13 +209,13 @@ Partial Public Class bPowerOfAttorneyColl
                         objNewPowerOfAttorney.GetRecord(.Item(lngCounter).BranchCode, .Item(lngCounter).AutoID)
 
                         ' Rows are matched to the originals by position, so the collection must
-                        ' still be in the order GetRecords loaded it. Only these five fields
-                        ' decide whether the row is updated; EffectiveDate is written and logged
-                        ' here but does not trigger an update on its own.
+                        ' still be in the order GetRecords loaded it. Only these six fields
+                        ' decide whether the row is updated.
                         If .Item(lngCounter).Name <> objPowerOfAttorneyOrig.Item(lngCounter).Name Or
                         .Item(lngCounter).Limit <> objPowerOfAttorneyOrig.Item(lngCounter).Limit Or
                         .Item(lngCounter).Designation <> objPowerOfAttorneyOrig.Item(lngCounter).Designation Or
                         .Item(lngCounter).ExpiryDate <> objPowerOfAttorneyOrig.Item(lngCounter).ExpiryDate Or
+                        .Item(lngCounter).EffectiveDate <> objPowerOfAttorneyOrig.Item(lngCounter).EffectiveDate Or
                         .Item(lngCounter).Status <> objPowerOfAttorneyOrig.Item(lngCounter).Status Then
 
                             objNewPowerOfAttorney.AutoID = .Item(lngCounter).AutoID
