@@ -158,6 +158,9 @@ Public Class RemittanceJobTests
         again.OperationType = EnumClass.RemitTransOperationType.Cancellation
         Assert.False(again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg1279") & vbCrLf, again.ErrorStr)
+        ' Looked up with the account it is drawn on, the cancellation is found; with another account it is not.
+        Assert.True(New bRemitTransaction().GetRecord(Br, CStr(first + 1), WorkingDate, EnumClass.RemittanceParam.DemandDraft, Series, CStr(DDHead)))
+        Assert.False(New bRemitTransaction().GetRecord(Br, CStr(first + 1), WorkingDate, EnumClass.RemittanceParam.DemandDraft, Series, CStr(POHead)))
     End Sub
 
     <Fact>
