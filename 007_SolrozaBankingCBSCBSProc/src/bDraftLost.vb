@@ -711,7 +711,7 @@ Public Class bDraftLost
             objBranchMaster = New bBranchMaster
             objBranchMaster = New bBranchMaster
             With objBranchMaster
-                If .GetRecord(BranchCode) Then
+                If .GetRecord(pBranchCode) Then
                     fGetLastRemitTransNo = IIf(IsDBNull(.LastRemitTransNo), 0, .LastRemitTransNo) + 1
                     .LastRemitTransNo = fGetLastRemitTransNo
                     If .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then
