@@ -82,6 +82,12 @@ Public Class bSecurityDetailsColl
                     rsList = oSecurityDet.GetList(pAcno_CustNo, pLimitNo_SecId, False, blnByCustNo, IsNewCustSecDtl)
                 End If
             End If
+            ' GetList returns Nothing when there are no rows. Each serial number ends with "|".
+            If Not rsList Is Nothing Then
+                For Each rowList As DataRow In rsList.Rows
+                    strList = strList & rowList(0).ToString() & "|"
+                Next
+            End If
             ' Cleared before filling so that loading alone does not write records back.
             blnInsUpdInPool = False
             If IsNothing(blnByCustNo) Then
