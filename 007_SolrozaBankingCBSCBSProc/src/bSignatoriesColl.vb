@@ -8,7 +8,8 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
 Imports Solroza.Banking.CBS.Enums
 ''' <summary>
 ''' Holds the signatories of one account in a 1-based Collection and writes them back through
-''' bSignatories. Each item is keyed by its position at the time it was added.
+''' bSignatories. Each item is keyed by its position at the time it was added, or by the next
+''' unused number when that key is still held.
 ''' </summary>
 Public Class bSignatoriesColl
     Inherits BusinessCommon
@@ -255,13 +256,11 @@ Public Class bSignatoriesColl
         Try
             mWorkingDate = ""
             objSig = New bSignatories
-            mColl = New bSignatoriesColl
             bNo = New bRunningNumbers
 
-            ' Loads the rows as they are stored now, before any deletion below. Save compares
-            ' against this copy by position, so item i here must be the same signatory as item i
-            ' in mcolSignatories.
-            mColl.GetRecords(dblAcNo, intSrNo)
+            ' Loads the rows as they are stored now, before any deletion below. Item i of this
+            ' copy is the stored row of item i in mcolSignatories, read by its AutoID.
+            mColl = AlignStored()
             ' With mIsDelExisting, every stored row for dblAcNo is deleted first. The comparison
             ' copy was already loaded above, so it still holds the deleted rows.
             If (mIsDelExisting) Then
@@ -275,17 +274,16 @@ Public Class bSignatoriesColl
                 For intSigI = 1 To .Count
                     ' AutoID 0 marks an item that has no database row yet and goes to the insert
                     ' branch. Any other value is an existing row, which is updated only when a
-                    ' compared field differs.
-                    If .Item(intSigI).AutoID <> 0 Then
+                    ' compared field differs, unless the stored rows were deleted above, when
+                    ' every item is inserted.
+                    If .Item(intSigI).AutoID <> 0 And Not mIsDelExisting Then
                         ' The working date is read per item from that item's branch and is only
                         ' used in the history entries.
                         mWorkingDate = FetchWorkingDate(.Item(intSigI).BranchCode)
                         objSig.GetRecord(.Item(intSigI).BranchCode, .Item(intSigI).AutoID)
                         ' Only these six fields decide whether a row is rewritten. A change to
                         ' EffectiveDate or DepositNumber alone causes no update and no history
-                        ' entry. When the saved list is longer than the stored one, Item returns a
-                        ' blank object for the extra positions, and the fields are compared with
-                        ' that.
+                        ' entry.
                         If .Item(intSigI).Name <> mColl.Item(intSigI).Name Or _
                         .Item(intSigI).Designation <> mColl.Item(intSigI).Designation Or _
                         .Item(intSigI).Limit <> mColl.Item(intSigI).Limit Or _
@@ -330,7 +328,7 @@ Public Class bSignatoriesColl
                                 End If
                                 If .Item(intSigI).Status <> mColl.Item(intSigI).Status Then
 
-                                    objHist.AddChanges(.Item(intSigI).BranchCode, pBatchID, "Signatories", "Status", mColl.Item(intSigI).Status, "Old Status : " & "Active", .Item(intSigI).Status, "New Status : " & "Deleted", .Item(intSigI).Acno, 0, mWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, objSig.AutoID, 0, EnumClass.AccountOpeningProcessEnum.CurrentAccount)
+                                    objHist.AddChanges(.Item(intSigI).BranchCode, pBatchID, "Signatories", "Status", mColl.Item(intSigI).Status, "Old Status : " & mColl.Item(intSigI).Status, .Item(intSigI).Status, "New Status : " & .Item(intSigI).Status, .Item(intSigI).Acno, 0, mWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, objSig.AutoID, 0, EnumClass.AccountOpeningProcessEnum.CurrentAccount)
                                 End If
                                 ' tracks changes in the CustNo field for a newly added joint holder
                                 If .Item(intSigI).custno <> mColl.Item(intSigI).CustNo Then
@@ -369,6 +367,22 @@ Public Class bSignatoriesColl
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Save", gModuleName)
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The stored row of each item, in this collection's order, read by its AutoID. An item
+    ''' without an AutoID gets a blank object.
+    ''' </summary>
+    Private Function AlignStored() As bSignatoriesColl
+        Dim aligned As New bSignatoriesColl
+        Dim i As Short
+        Dim objStored As bSignatories
+        For i = 1 To Me.Count
+            objStored = New bSignatories
+            If Item(i).AutoID <> 0 Then objStored.GetRecord(Item(i).BranchCode, Item(i).AutoID)
+            aligned.mcolSignatories.Add(objStored)
+        Next
+        Return aligned
     End Function
 
     Public Sub New()
