@@ -68,6 +68,41 @@ Public Class AccountJobTests
     End Sub
 
     <Fact>
+    Public Sub AnAccountsSignatoriesSavedAgainAreKeptAndLoggedByRow()
+        Client.Run(AddressOf SignatoriesScenario)
+    End Sub
+
+    ' The signatories screen: two signatories of an account saved, read back and saved again over the stored
+    ' ones (delete existing), both still there; then the first removed and the second's limit raised, logged as
+    ' that limit alone (the second compared with its own stored row, not the first's).
+    Private Shared Sub SignatoriesScenario()
+        Dim ac As bAccounts = OpenSb(NewCustomer(1001, "KAVYA IYER", customerType:=1), "KAVYA IYER", 0)
+        Dim sigs As New bSignatoriesColl
+        sigs.Add(0, 1001, ac.AcNo, "KAVYA IYER", "DIRECTOR", 50000D, DBNull.Value, 0, #12/14/2026#)
+        sigs.Add(0, 1001, ac.AcNo, "ARUN IYER", "MANAGER", 20000D, DBNull.Value, 0, #12/14/2026#)
+        Assert.True(sigs.Save(EnumClass.AcAddEditEnum.Add))
+        Dim again As New bSignatoriesColl
+        again.GetRecords(ac.AcNo)
+        Assert.Equal(2S, again.Count)
+        Assert.True(again.Save(EnumClass.AcAddEditEnum.Modify, True))
+        Dim back As New bSignatoriesColl
+        back.GetRecords(ac.AcNo)
+        Assert.Equal({"KAVYA IYER", "ARUN IYER"}, {back.Item(1).Name, back.Item(2).Name})
+
+        back.Delete(1)
+        back.Item(1).Limit = 25000D
+        back.RecordChanges = True : back.objHist = New bChangeHistory : back.lngUserID = 1
+        back.pBatchID = CInt(New bRunningNumbers().NextNumber(EnumClass.RunningNumbersEnum.ChangeHistoryBatchID))
+        Assert.True(back.Save(EnumClass.AcAddEditEnum.Modify))
+        Dim hist As DataTable = back.objHist.GetListByBatchId(back.pBatchID, 1001)
+        Assert.Equal({"20000"}, hist.Rows.Cast(Of DataRow).Select(Function(r) Val(r("OldValue") & "").ToString()).ToArray())
+        Dim kept As New bSignatoriesColl
+        kept.GetRecords(ac.AcNo)
+        Assert.Equal({"KAVYA IYER", "ARUN IYER"}, {kept.Item(1).Name, kept.Item(2).Name})
+        Assert.Equal(25000D, kept.Item(2).Limit)
+    End Sub
+
+    <Fact>
     Public Sub AnAccountMastersCorrectionsLogOnlyWhatChanged()
         Client.Run(AddressOf MasterCorrectionScenario)
     End Sub
