@@ -25,8 +25,7 @@ Partial Public Class bPowerOfAttorneyColl
     End Property
 
     ''' <summary>
-    ''' An index past the end returns a blank bPowerOfAttorney instead of raising an error. Save
-    ''' depends on this: entries beyond the stored list are compared against an empty object.
+    ''' An index past the end returns a blank bPowerOfAttorney instead of raising an error.
     ''' </summary>
     Public Function Item(ByRef Index As Object) As bPowerOfAttorney
         'used when referencing an element in the collection
@@ -174,7 +173,6 @@ Partial Public Class bPowerOfAttorneyColl
             objNewPowerOfAttorney = New bPowerOfAttorney
             objChangeHistory = New bChangeHistory
             objRunningNumbers = New bRunningNumbers
-            objPowerOfAttorneyOrig = New bPowerOfAttorneyColl
             fDate = Nothing
 
 
@@ -187,9 +185,9 @@ Partial Public Class bPowerOfAttorneyColl
                 Next
             End If
 
-            ' The originals are loaded after the optional delete above, so when mIsDelExisting is
-            ' True they reflect the stored state after that delete.
-            objPowerOfAttorneyOrig.GetRecords(dblAcNo)
+            ' Item i of the originals is the stored row of item i in this collection, read by its
+            ' AutoID.
+            objPowerOfAttorneyOrig = AlignStored()
 
             If RecordChanges = True Then
                 ' One running number is taken for the whole save, and every change-history entry
@@ -201,15 +199,14 @@ Partial Public Class bPowerOfAttorneyColl
             With mcolPowerOfAttorney
                 For lngCounter = 1 To .Count
                     'records that already exist are updated when changed,
-                    'new ones are inserted
-                    If .Item(lngCounter).AutoID <> 0 Then
+                    'new ones are inserted, and so is every one when the stored rows were deleted above
+                    If .Item(lngCounter).AutoID <> 0 And Not mIsDelExisting Then
                         fDate = FetchWorkingDate(.Item(lngCounter).BranchCode) 'that is the effective working date for this particular branch
                         ' The same object is reused for every row, so the stored record is loaded
                         ' into it before its fields are overwritten with the edited values.
                         objNewPowerOfAttorney.GetRecord(.Item(lngCounter).BranchCode, .Item(lngCounter).AutoID)
 
-                        ' Rows are matched to the originals by position, so the collection must
-                        ' still be in the order GetRecords loaded it. Only these six fields
+                        ' Each row is compared with its own stored row. Only these six fields
                         ' decide whether the row is updated.
                         If .Item(lngCounter).Name <> objPowerOfAttorneyOrig.Item(lngCounter).Name Or
                         .Item(lngCounter).Limit <> objPowerOfAttorneyOrig.Item(lngCounter).Limit Or
@@ -295,6 +292,22 @@ Partial Public Class bPowerOfAttorneyColl
             objChangeHistory = Nothing
             objRunningNumbers = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The stored row of each entry, in this collection's order, read by its AutoID. An entry
+    ''' without an AutoID gets a blank object.
+    ''' </summary>
+    Private Function AlignStored() As bPowerOfAttorneyColl
+        Dim aligned As New bPowerOfAttorneyColl
+        Dim i As Short
+        Dim objStored As bPowerOfAttorney
+        For i = 1 To Me.Count
+            objStored = New bPowerOfAttorney
+            If Item(i).AutoID <> 0 Then objStored.GetRecord(Item(i).BranchCode, Item(i).AutoID)
+            aligned.mcolPowerOfAttorney.Add(objStored)
+        Next
+        Return aligned
     End Function
 
     Public Overloads Sub Dispose() Implements IDisposable.Dispose
