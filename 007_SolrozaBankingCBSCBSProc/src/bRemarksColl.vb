@@ -146,7 +146,7 @@ Public Class bRemarksColl
 
     Public Function Save(ByRef intAddEdit As AcAddEditEnum, Optional ByVal mIsDelExisting As Boolean = False) As Boolean
         Dim objRemark As New bRemarks
-        Dim objRemarks As New bRemarksColl
+        Dim objRemarks As bRemarksColl
         Dim objChangeHistory As New bChangeHistory
         Dim objRunningNumbers As bRunningNumbers
         Dim intRunNo As Integer, intCount As Integer
@@ -160,9 +160,9 @@ Public Class bRemarksColl
             Next
         End If
 
-        ' Reload the stored remarks to compare against. This runs after the optional delete, so it
-        ' sees the state after that delete.
-        objRemarks.GetRecords(dblAcNo, intSrNo)
+        ' The stored remarks to compare against: item i is the stored row of item i in this
+        ' collection, read by its Auto.
+        objRemarks = AlignStored()
 
         If RecordChanges Then
             ' One running number per save groups every history entry written by this save. It is
@@ -173,15 +173,14 @@ Public Class bRemarksColl
         With mcolRemarks
             For intCount = 1 To .Count
                 ' A nonzero Auto is an already stored remark, updated only when its remark, type
-                ' or status differs. Zero is a new remark, inserted.
-                If .Item(intCount).Auto <> 0 Then
+                ' or status differs. Zero is a new remark, inserted, and so is every remark when
+                ' the stored rows were deleted above.
+                If .Item(intCount).Auto <> 0 And Not mIsDelExisting Then
                     objNewRec = FetchWorkingDate(.Item(intCount).BranchCode)
 
                     objRemark.GetRecord(.Item(intCount).BranchCode, .Item(intCount).Auto)
 
-                    ' Items are paired by position with the freshly loaded copy, so both lists
-                    ' must hold the same remarks in the same order. A position past the stored
-                    ' count is compared against a blank remark.
+                    ' Each item is compared with its own stored row.
                     If .Item(intCount).Remarks <> objRemarks.Item(intCount).Remarks Or .Item(intCount).rType <> objRemarks.Item(intCount).rType Or .Item(intCount).Status <> objRemarks.Item(intCount).Status Then
 
                         objRemark.Auto = .Item(intCount).Auto
@@ -203,9 +202,7 @@ Public Class bRemarksColl
                             End If
 
                             If .Item(intCount).Status <> objRemarks.mcolRemarks.Item(intCount).Status Then
-                                ' The history text always reads Active to Deleted, whatever the
-                                ' two status values are.
-                                objChangeHistory.AddChanges(.Item(intCount).BranchCode, intRunNo, "Remarks", "Status", objRemarks.mcolRemarks.Item(intCount).Status, "Old Status : Active", .Item(intCount).Status, "New Status : Deleted", .Item(intCount).Acno, 0, objNewRec, lngUserID, , , , , objRemark.Auto)
+                                objChangeHistory.AddChanges(.Item(intCount).BranchCode, intRunNo, "Remarks", "Status", objRemarks.mcolRemarks.Item(intCount).Status, "Old Status : " & objRemarks.mcolRemarks.Item(intCount).Status, .Item(intCount).Status, "New Status : " & .Item(intCount).Status, .Item(intCount).Acno, 0, objNewRec, lngUserID, , , , , objRemark.Auto)
                             End If
                         End If
                     End If
@@ -236,6 +233,22 @@ Public Class bRemarksColl
         objRemarks = Nothing
         objChangeHistory = Nothing
         objRunningNumbers = Nothing
+    End Function
+
+    ''' <summary>
+    ''' The stored row of each remark, in this collection's order, read by its Auto. A remark
+    ''' without an Auto gets a blank object.
+    ''' </summary>
+    Private Function AlignStored() As bRemarksColl
+        Dim aligned As New bRemarksColl
+        Dim i As Short
+        Dim objStored As bRemarks
+        For i = 1 To Me.Count
+            objStored = New bRemarks
+            If Item(i).Auto <> 0 Then objStored.GetRecord(Item(i).BranchCode, Item(i).Auto)
+            aligned.mcolRemarks.Add(objStored)
+        Next
+        Return aligned
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
