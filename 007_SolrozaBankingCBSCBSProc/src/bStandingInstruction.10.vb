@@ -119,7 +119,7 @@ Partial Public Class bStandingInstruction
                             ' Otherwise the alert text is recorded and the SI is skipped with
                             ' blnFound still False, so the alert is raised but no unexecution
                             ' charge is posted and the next date is not moved.
-                            rLienRowsCollection = rsLien.Select("LienForAccount=" & rowSI("CreditAcno") & " and indicator is null or indicator=0")
+                            rLienRowsCollection = rsLien.Select("LienForAccount=" & rowSI("CreditAcno") & " and (indicator is null or indicator=0)")
                             If rLienRowsCollection.Length = 0 Then
                                 strUnExecuteAlerts.Append("SI Credit Account Not Match with Lien Credit Account.")
                                 GoTo GoForNextBlock
@@ -796,6 +796,18 @@ GoForNextBlock:
                     ' the charge PL account is found. It posts both the debit-account leg and the
                     ' PL leg.
                     If (Not IsDBNull(rowSI("UnExecutionChg")) AndAlso rowSI("UnExecutionChg") <> 0) And plAcNoForSICharges <> 0 Then
+                        bDailyTrans.InitTrn()
+                        bDailyTrans.TransactionCode = 0
+                        bDailyTrans.TrnDate = WorkingDate
+                        bDailyTrans.Authorised = AuthorisedEnum.Authorised
+                        bDailyTrans.AuthorisationTime = Now()
+                        bDailyTrans.AuthorisationNode = NodeID
+                        bDailyTrans.EntryNode = NodeID
+                        bDailyTrans.OperatorID = UserId
+                        bDailyTrans.Supervisor = UserId
+                        bDailyTrans.SystemGenerated = 1
+                        bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
+                        bDailyTrans.TrnProcessType = TransProcessEnum.SI
                         If bDailyTrans.Accounts.GetRecord(plAcNoForSICharges, Nothing, 0, 0, True, True) Then
                             bDailyTrans.Amount = rowSI("UnExecutionChg")
                             bDailyTrans.AcNo = rowSI("DebitAcno")
