@@ -179,7 +179,7 @@ Public Class bSuretyAccountColl
 
                     If .Status = SuretyMasterStatusEnum.mtdeleted Then
                         IsValidSurety = False
-                        ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0207") & "|"
+                        ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0207") & "|"
                     End If
 
                     If .Authorised Then
@@ -205,6 +205,7 @@ Public Class bSuretyAccountColl
         ' One object is reused for every row, and its fields are overwritten before each write.
         Dim objSuretyAcCtr As bSuretyAccount = New bSuretyAccount
         Dim objOldColl As bSuretyAccountColl
+        Dim objOldRow As bSuretyAccount
         Dim lngTranCode As Integer
         Dim intCount As Short
         Dim strAccountName As String
@@ -221,8 +222,8 @@ Public Class bSuretyAccountColl
             objOldColl = New bSuretyAccountColl
             'Check for duplicates
             If checkSameSuretyInColl() Then Return False
-            ' Reloads the stored rows so each row can be compared with the stored row at the same
-            ' position.
+            ' Reloads the stored rows so each row can be compared with the stored row of the same
+            ' Auto.
             objOldColl.GetRecords(dblAcNo)
 
             ' One transaction code ties together all history entries of this save.
@@ -236,9 +237,9 @@ Public Class bSuretyAccountColl
                     ' row.
                     If .Item(intCount).Auto_Renamed <> 0 Then
                         If objSuretyAcCtr.GetRecord(.Item(intCount).BranchCode, .Item(intCount).Auto_Renamed) Then
-                            ' Rows are paired by position, so both lists must come back in the
-                            ' same order.
-                            If .Item(intCount).SuretyCode <> objOldColl.Item(intCount).SuretyCode Or .Item(intCount).Status <> objOldColl.Item(intCount).Status Then
+                            ' Rows are paired by Auto with the stored row.
+                            objOldRow = objOldColl.FindByAuto(.Item(intCount).Auto_Renamed)
+                            If .Item(intCount).SuretyCode <> objOldRow.SuretyCode Or .Item(intCount).Status <> objOldRow.Status Then
                                 objSuretyAcCtr.BranchCode = .Item(intCount).BranchCode
                                 objSuretyAcCtr.Acno = .Item(intCount).Acno
                                 objSuretyAcCtr.SuretyCode = .Item(intCount).SuretyCode
@@ -247,16 +248,16 @@ Public Class bSuretyAccountColl
 
                                 If RecordChanges Then
                                     ' If any changes than add to history
-                                    If .Item(intCount).Status <> objOldColl.Item(intCount).Status Then
+                                    If .Item(intCount).Status <> objOldRow.Status Then
                                         strField = "Status"
-                                        objhistory.OldValue = objOldColl.Item(intCount).Status
-                                        objhistory.OldDesc = "Active"
+                                        objhistory.OldValue = objOldRow.Status
+                                        objhistory.OldDesc = IIf(objOldRow.Status = 0, "Active", "Deleted")
                                         objhistory.NewValue = .Item(intCount).Status
-                                        objhistory.NewDesc = "Deleted"
+                                        objhistory.NewDesc = IIf(.Item(intCount).Status = 0, "Active", "Deleted")
                                     Else
                                         strField = "SuretyCode"
-                                        objhistory.OldValue = objOldColl.Item(intCount).SuretyCode
-                                        objhistory.OldDesc = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0209"), objOldColl.Item(intCount).SuretyCode)
+                                        objhistory.OldValue = objOldRow.SuretyCode
+                                        objhistory.OldDesc = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0209"), objOldRow.SuretyCode)
                                         objhistory.NewValue = .Item(intCount).SuretyCode
                                         objhistory.NewDesc = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0210"), .Item(intCount).SuretyCode)
                                         ' The description is cut to 200 characters.
@@ -295,6 +296,14 @@ Public Class bSuretyAccountColl
             objhistory = Nothing
             objRunningNumber = Nothing
         End Try
+    End Function
+
+    Private Function FindByAuto(ByVal pAuto As Object) As bSuretyAccount
+        Dim objRow As bSuretyAccount
+        For Each objRow In mcolSuretyAccount
+            If objRow.Auto_Renamed = pAuto Then Return objRow
+        Next
+        Return New bSuretyAccount
     End Function
 
     Private Function checkSameSuretyInColl() As Boolean
