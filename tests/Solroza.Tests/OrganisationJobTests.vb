@@ -83,6 +83,11 @@ Public Class OrganisationJobTests
         Assert.True(teller.DoLogOut(node))
         Assert.True(hist.GetRecord(CInt(node), teller.code))
         Assert.IsType(Of Date)(hist.EndTime)
+        ' An update of the terminal from a fresh object, not loaded first, saves the caller's values.
+        Dim relevel As New bTerminals With {.Code = node, .BranchCode = 1001, .NodeAddress = "TELLER-PC" & no, .Level = 4}
+        Assert.True(relevel.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(attached.GetRecord(node))
+        Assert.Equal(4, CInt(attached.Level))
 
         ' Menu rights: the user master (program 101) opened to level 3, closed to level 4.
         Dim menus As New bMenuList
