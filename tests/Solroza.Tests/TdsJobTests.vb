@@ -53,6 +53,10 @@ Public Class TdsJobTests
         Assert.True(New bTDSExemption().PassReject(2, exempt.Auto_Renamed, EnumClass.TransactionPassRejectEnum.Pass))
         ' Passing saves the declaration under the number it was entered with.
         Assert.True(New bTDSExemption().GetRecordByAuto(exempt.Auto_Renamed))
+        ' The passed declaration is stored with a null status: a second one for the same customer is refused.
+        Dim twice As New bTDSExemption With {.CustomerNumber = cust, .AcNo = fd, .IsExmpted = 1, .ExemptionReason = "FORM 15H", .Operator_Renamed = 1}
+        Assert.False(twice.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(twice.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0197") & "|", twice.ErrorStr)
         Assert.False(interest.IsTDSApplicable(fd, 12000D, rate))
         Assert.True(interest.IsTDSApplicable(small, 12000D, rate))
 
