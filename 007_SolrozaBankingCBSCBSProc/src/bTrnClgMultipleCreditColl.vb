@@ -119,8 +119,8 @@ Public Class bTrnClgMultipleCreditColl
 	End Sub
 	
 	''' <summary>
-	''' If the data layer returns an empty list, FillCollection is skipped and the existing entries
-	''' are left unchanged.
+	''' If the data layer returns an empty list, FillCollection is skipped, the existing entries
+	''' are left unchanged and False is returned. True is returned when entries are loaded.
 	''' </summary>
 	Public Function GetRecords(ByVal BranchID As Integer, ByVal lRecNo As Integer, ByVal vTrnDate As Object) As Boolean
 		
@@ -133,6 +133,7 @@ Public Class bTrnClgMultipleCreditColl
             sStr = GetStrings(objData.GetList(BranchID, lRecNo, vTrnDate), "^", "|")
             If sStr <> "" Then
                 FillCollection(BranchID, sStr, lRecNo, vTrnDate)
+                GetRecords = True
             End If
 
         Catch ex As Exception
