@@ -44,7 +44,7 @@ Public Module basGen
     ''' </summary>
     Private Sub SaveErrorLog(ByVal strLog As String)
         Dim LoggingFileName As String
-        LoggingFileName = ConfigurationManager.AppSettings("ErrorLogPath").Trim("/"c, "\"c)
+        LoggingFileName = ConfigurationManager.AppSettings("ErrorLogPath").TrimEnd("/"c, "\"c)
         LoggingFileName = LoggingFileName & "\d" & Date.Now.ToString("ddMMyyyy", New CultureInfo("en-US")) & ".txt"
         strLog = Date.Now.ToString("hh:mm:ss tt", New CultureInfo("en-US")) & vbCrLf & strLog & vbCrLf
         IO.File.AppendAllText(LoggingFileName, strLog)
