@@ -422,8 +422,8 @@ Partial Public Class DataCommon
         Dim strLogFilePath As String
         Try
             strLogFilePath = ConfigurationManager.AppSettings("ErrorLogPath").ToString
-            ' Separators are trimmed so exactly one backslash joins the folder and the file name.
-            strLogFilePath = strLogFilePath.Trim("/"c, "\"c)
+            ' Trailing separators are trimmed so exactly one backslash joins the folder and the file name.
+            strLogFilePath = strLogFilePath.TrimEnd("/"c, "\"c)
             ' One file per day, named Aler followed by yyyyMMdd. The en-US culture keeps the
             ' digits and AM/PM fixed whatever the server locale is.
             strLogFilePath = strLogFilePath & "\Aler" & Date.Now.ToString("yyyyMMdd", New System.Globalization.CultureInfo("en-US")) & ".txt"
