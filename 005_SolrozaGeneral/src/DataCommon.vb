@@ -1546,7 +1546,7 @@ Public Class DataCommon
         Dim ErrorPath As String = ConfigurationSettings.AppSettings("ErrorLogPath").ToString
         Dim LoggingFile As IO.StreamWriter
         Dim LoggingFileName As String
-        LoggingFileName = ErrorPath.Trim("/"c, "\"c)
+        LoggingFileName = ErrorPath.TrimEnd("/"c, "\"c)
         LoggingFileName = LoggingFileName + "\d" + Date.Now.ToString("ddMMyyyy", New System.Globalization.CultureInfo("en-US")) + ".txt"
         strLog = Date.Now.ToString("hh:mm:ss tt", New System.Globalization.CultureInfo("en-US")) + vbCrLf + strLog
         If (IO.File.Exists(LoggingFileName)) Then
