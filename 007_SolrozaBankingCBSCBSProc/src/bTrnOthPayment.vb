@@ -435,8 +435,8 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                Else
                   .CrDr = TransactionNatureEnum.Debit
                End If
-               ' When IsValid is False nothing is posted here, DailyAuto is left unchanged, and
-               ' mTrnScrollID stays 0.
+               ' When IsValid is False nothing is posted here and the function returns False
+               ' before the adjust entry.
                If .IsValid Then
                   If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                      i = .TrnAuto
@@ -448,6 +448,9 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                      PostAcEntryforTDSGovPay = False
                      GoTo ExitFunction
                   End If
+               Else
+                  PostAcEntryforTDSGovPay = False
+                  GoTo ExitFunction
                End If
             End With
          End If
@@ -495,10 +498,10 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                .TrnType = 1
             End If
             If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-               PostAcEntryforTDSGovPay = False
+               PostAcEntryforTDSGovPay = True
                GoTo ExitFunction
             Else
-               PostAcEntryforTDSGovPay = True
+               PostAcEntryforTDSGovPay = False
                GoTo ExitFunction
             End If
          End With
@@ -515,16 +518,16 @@ ExitFunction:
    ''' <summary>
    ''' PaymentMode 2 takes the BCPO path. Posting runs before InsUpdForGov because the BCPO posting
    ''' sets DailyAuto, which is then passed to InsUpdForGov. On the other path DailyAuto keeps
-   ''' whatever value it already had.
+   ''' whatever value it already had. InsUpdForGov runs only when the posting succeeded.
    ''' </summary>
    Public Function InsUpdPayToGov(ByVal pStartDate As Object, ByVal pEndDate As Object) As Boolean
       Dim ObjTDSPay As dTDSMaster
       Try
          ObjTDSPay = New dTDSMaster
          If Me.PaymentMode = 2 Then
-            PostAcEntryforTDSGovPay(True)
+            If PostAcEntryforTDSGovPay(True) = False Then Return False
          Else
-            PostAcEntryforTDSGovPay(False)
+            If PostAcEntryforTDSGovPay(False) = False Then Return False
          End If
          InsUpdPayToGov = ObjTDSPay.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, PaymentRemarks, PaymentOpr, Me.DailyAuto, 0, Me.PaymentMode, 0)
       Catch ex As Exception
