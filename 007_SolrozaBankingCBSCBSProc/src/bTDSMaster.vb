@@ -1051,11 +1051,11 @@ Public Class bTDSMaster
             objData = New dTDSMaster
             ' PaymentMode 2 selects the bank cheque posting path. The posting runs before
             ' InsUpdForGov so DailyAuto already holds the new voucher number when the master rows
-            ' are updated.
+            ' are updated. When the posting fails, nothing is recorded.
             If PaymentMode = 2 Then
-                PostAcEntryforTDSGovPay(True)
+                If PostAcEntryforTDSGovPay(True) = False Then Return False
             Else
-                PostAcEntryforTDSGovPay(False)
+                If PostAcEntryforTDSGovPay(False) = False Then Return False
             End If
             InsUpdPayToGov = objData.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, _
                                                   PaymentRemark, PaymentOperator, DailyAuto, GovPayNode, PaymentMode, branchCode)
@@ -1484,8 +1484,8 @@ ProcExit:
                         .CrDr = TransactionNatureEnum.Contra '1
                     End If
 
-                    ' When IsValid is False nothing is inserted, and the credit leg below goes out
-                    ' with scroll 0 and batch 0.
+                    ' When IsValid is False nothing is inserted and the function returns False
+                    ' before the credit leg.
                     If .IsValid Then
                         If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             pAuto = .TrnAuto
@@ -1496,6 +1496,9 @@ ProcExit:
                             PostAcEntryforTDSGovPay = False
                             Exit Function
                         End If
+                    Else
+                        PostAcEntryforTDSGovPay = False
+                        Exit Function
                     End If
                 End With
             End If
