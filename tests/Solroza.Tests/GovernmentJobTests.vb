@@ -122,6 +122,13 @@ Public Class GovernmentJobTests
             .PartyName = "GOPAL SHARMA", .BillNo = "EB-30-1", .BillDate = WorkingDate, .Valid = 1, .paymenttype = 1}
         Assert.True(ut.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bTrnUtility().GetRecord(bill, WorkingDate, Br))
+        ' A charge of 12.50 with paise, entered on the saved entry, is kept to the paisa.
+        Dim fee As New bTrnUtility
+        Assert.True(fee.GetRecord(bill, WorkingDate, Br))
+        fee.Charges = 12.5
+        Assert.True(fee.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(fee.GetRecord(bill, WorkingDate, Br))
+        Assert.Equal(12.5, fee.Charges)
         Assert.Equal(power0 + 850D, Balance(PowerHead, True))
     End Sub
 

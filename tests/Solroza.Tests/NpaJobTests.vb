@@ -77,6 +77,10 @@ Public Class NpaJobTests
         pass = New bTrnWrittenOff
         Assert.True(pass.Pass(wo.AutoNo, WorkingDate, LoanJobTests.Br, 1, 3), pass.ErrorStr)
         Assert.Equal(1S, pass.Authorised)
+        ' Passing saves the entry under its own number: it is found by it, authorised.
+        Dim passed As New bTrnWrittenOff
+        Assert.True(passed.GetRecord(wo.AutoNo, WorkingDate, LoanJobTests.Br))
+        Assert.Equal(1S, passed.Authorised)
         Dim vouchers As DataTable = Rows("select acno, crdr, amount from dailytransactions where particulars like 'WrittenOff Amount%' and (acno = " &
             late & " or particulars like '%" & late & "') order by crdr desc")
         Assert.Equal(2, vouchers.Rows.Count)
