@@ -342,14 +342,13 @@ Public Class bcommemoStockReceived
                     strError = "Commemorative Code Not Found|"
                     Exit Function
                 End If
-                ' Stock and vouchers are posted before this row is saved. If the save below
-                ' returns False, nothing here reverses them.
-                UpdateStockDetail(Me.BranchCode, Me.CommemoCode, Me.NoOfUnits)
-                ' Both voucher amounts are pAmt, so the debit and credit always match. The balance
-                ' GL account is debited and the credit GL account is credited.
-                GenerateCommemoStockReceivedVouchers(Me.BranchCode, lCreditGLAcNo, lBalGlAcNo, pSpr, pTerminal, pAmt, pAmt)
+                ' Stock and vouchers are posted only after this row is saved.
                 ' Update mode writes into row 0 of the table that GetRecord(pAuto) loaded above.
                 If InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
+                    UpdateStockDetail(Me.BranchCode, Me.CommemoCode, Me.NoOfUnits)
+                    ' Both voucher amounts are pAmt, so the debit and credit always match. The balance
+                    ' GL account is debited and the credit GL account is credited.
+                    GenerateCommemoStockReceivedVouchers(Me.BranchCode, lCreditGLAcNo, lBalGlAcNo, pSpr, pTerminal, pAmt, pAmt)
                     Pass = True
                 Else
                     strError = "Error While Passing The Record|"
