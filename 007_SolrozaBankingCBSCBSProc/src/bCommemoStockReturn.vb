@@ -332,7 +332,7 @@ Public Class bCommemoStockReturn
     ''' <summary>
     ''' Approves a return. Returns True only when the record is saved; otherwise returns False with
     ''' the reason in strError, each message ending in "|". Stock balances and both ledger entries
-    ''' are written before the record is saved.
+    ''' are written only after the record is saved.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal, ByVal pBrCode As Int32) As Boolean
         
@@ -381,17 +381,18 @@ Public Class bCommemoStockReturn
                         Return False
                     End If
                
-                    ' The head office side uses pBrCode from the caller, while the branch side
-                    ' uses the returning branch on the record. Both move by NoOfUnits, not by
-                    ' Amount.
-                    Call UpdateHOStockDetail(pBrCode, Me.CommemoCode, Me.NoOfUnits)
-                    Call UpdateBrStockDetail(Me.BranchCode, Me.CommemoCode, Me.NoOfUnits)
-                 
-                    ' The ledger amount is pAmt from the caller, not the Amount stored on the
-                    ' record. The branch's received account is credited and the master balance
-                    ' account is debited.
-                    Call GenerateCommemoStockReturnHo(Me.BranchCode, SalUpBr_Account, GlAcno, pSpr, pTerminal, pAmt)
+                    ' Stock and vouchers are posted only after this row is saved.
                     If InsertUpdateRecord(DataUpdateEnum.Update) = True Then
+                        ' The head office side uses pBrCode from the caller, while the branch side
+                        ' uses the returning branch on the record. Both move by NoOfUnits, not by
+                        ' Amount.
+                        Call UpdateHOStockDetail(pBrCode, Me.CommemoCode, Me.NoOfUnits)
+                        Call UpdateBrStockDetail(Me.BranchCode, Me.CommemoCode, Me.NoOfUnits)
+
+                        ' The ledger amount is pAmt from the caller, not the Amount stored on the
+                        ' record. The branch's received account is credited and the master balance
+                        ' account is debited.
+                        Call GenerateCommemoStockReturnHo(Me.BranchCode, SalUpBr_Account, GlAcno, pSpr, pTerminal, pAmt)
                         Pass = True
                     Else
                         strError = "Error While Passing The Record" & "|"
