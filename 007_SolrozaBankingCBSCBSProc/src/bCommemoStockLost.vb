@@ -337,12 +337,13 @@ Public Class bCommemoStockLost
         End Try
     End Function
     ''' <summary>
-    ''' Authorises a loss entry. The order is fixed: the operator check, then the stock reduction,
-    ''' then the debit/credit voucher pair, then saving the record. pSpr is recorded as supervisor
-    ''' and also as operator on both vouchers. The voucher amount is pAmt from the caller, not the
-    ''' record's Amount. Returns False with a "|"-terminated strError when the record is missing or
-    ''' already authorised, the supervisor equals the entry operator, the code is not in the master,
-    ''' a branch other than 9999 has no currency record, or the save fails.
+    ''' Authorises a loss entry. The order is fixed: the operator check, then saving the record,
+    ''' and only after a good save the stock reduction and the debit/credit voucher pair. pSpr is
+    ''' recorded as supervisor and also as operator on both vouchers. The voucher amount is pAmt
+    ''' from the caller, not the record's Amount. Returns False with a "|"-terminated strError when
+    ''' the record is missing or already authorised, the supervisor equals the entry operator, the
+    ''' code is not in the master, a branch other than 9999 has no currency record, or the save
+    ''' fails.
     ''' </summary>
     Public Function Pass(ByVal pAuto As Integer, ByRef pSpr As Integer, ByVal pTerminal As Integer, ByVal pAmt As Decimal, ByVal pBrCode As Integer) As Boolean
         Dim clsStockDt As New bCommemoStockDtl
@@ -387,18 +388,19 @@ Public Class bCommemoStockLost
                         strError = "Branch Currency Record Not Found|"
                         Exit Function
                     End If
-                    ' NoOfUnits is passed as the stock quantity, so stock moves by units, not by
-                    ' money.
-                    Call UpdateHOStockDetail(BranchCode, CommemoCode, NoOfUnits)
-                    ' Branch code 9999 takes the head-office path, which credits the master's
-                    ' BalanceGlAcno. Every other branch credits that branch's ReceivedGLACNO for
-                    ' the currency. Both paths debit the master's LostPLAcno.
-                    If BranchCode = 9999 Then
-                        Call GenerateCommemoStockHoLost(BranchCode, SbLgr, LostPlAcno, pSpr, pTerminal, pAmt)
-                    Else
-                        Call GenerateCommemoStockBrLost(BranchCode, BrInvAcNo, LostPlAcno, pSpr, pTerminal, pAmt)
-                    End If
+                    ' Stock and vouchers are posted only after this row is saved.
                     If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) = True Then
+                        ' NoOfUnits is passed as the stock quantity, so stock moves by units, not by
+                        ' money.
+                        Call UpdateHOStockDetail(BranchCode, CommemoCode, NoOfUnits)
+                        ' Branch code 9999 takes the head-office path, which credits the master's
+                        ' BalanceGlAcno. Every other branch credits that branch's ReceivedGLACNO for
+                        ' the currency. Both paths debit the master's LostPLAcno.
+                        If BranchCode = 9999 Then
+                            Call GenerateCommemoStockHoLost(BranchCode, SbLgr, LostPlAcno, pSpr, pTerminal, pAmt)
+                        Else
+                            Call GenerateCommemoStockBrLost(BranchCode, BrInvAcNo, LostPlAcno, pSpr, pTerminal, pAmt)
+                        End If
                         Pass = True
                     Else
                         strError = "Error While Passing The Record|"
