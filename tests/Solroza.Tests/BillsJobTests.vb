@@ -323,6 +323,7 @@ Public Class BillsJobTests
 
     ' A cheque of 4000 drawn on a customer of the branch, sent by another bank for collection (base type 7,
     ' ICC), booked and passed by a second user: the drawer's account is debited and the bills head credited.
+    ' A second cheque above the drawer's remaining funds is booked but refused at the pass.
     Private Shared Sub IccScenario()
         CreatePostingProcedures()
         FourDigitBranch(Br, "J22 BRANCH")
@@ -356,6 +357,26 @@ Public Class BillsJobTests
         Assert.Equal(4000D, passed.CreditAmount)
         Assert.Equal(drawer - 4000D, Balance(acno))
         Assert.Equal(bills + 4000D, Balance(BillsHead, True))
+
+        ' A second cheque of 50000 on the same drawer, now holding 6000: the pass is refused for the
+        ' shortfall, and neither the row nor the books change.
+        Dim big As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBooking, .BranchCode = Br, .iccType = control.Code,
+            .BaseType = control.BaseType, .ICCDate = WorkingDate, .DraweeonOwnBranch = 1, .AccountNumber = acno, .chqddindicator = 2,
+            .chqddalpha = "J", .chqddnumber = "504", .chqdddate = WorkingDate, .CreditAmount = 50000D, .pay = "J22 PAYEE",
+            .bywhom = "J22 COURIER", .recbank = 999999, .sendbank = "J22 OTHER BANK", .nodenumber = 3, .Operator_Renamed = 1}
+        Assert.True(big.IsValid(), big.ErrorStr)
+        Assert.True(big.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), big.ErrorStr)
+        drawer = Balance(acno) : bills = Balance(BillsHead, True)
+        Dim refuse As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBookingAuthorise}
+        Assert.True(refuse.GetRecord(Br, control.Code, big.ICCNumber, yr), refuse.ErrorStr)
+        refuse.Supervisor = 2
+        Assert.False(refuse.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.Contains("Balance Short", refuse.ErrorStr)
+        Dim unpassed As New bicc
+        Assert.True(unpassed.GetRecord(Br, control.Code, big.ICCNumber, yr))
+        Assert.Equal(0S, unpassed.isBookingAuthorised)
+        Assert.Equal(drawer, Balance(acno))
+        Assert.Equal(bills, Balance(BillsHead, True))
     End Sub
 
     <Fact>
