@@ -11,7 +11,8 @@ Imports Solroza.Banking.CBS.Enums
 ' verified (a bill without a lorry receipt is refused); an outward bill despatched, its proceeds received
 ' and realised with commission (a receipt not matching the bills' net total is refused); two inward bills booked under an inward (IBC)
 ' control (one without the sending party is refused). A bank guarantee of 100000 with 10% margin issued
-' under a guarantee limit, extended by 3 months and closed, each step passed by a second user.
+' under a guarantee limit, extended by 3 months and closed, each step passed by a second user. A guarantee
+' received from another bank is not passed by the clerk who entered its receipt.
 Public Class BillsJobTests
 
     Private Const Br As Integer = 1022
@@ -419,6 +420,34 @@ Public Class BillsJobTests
             Assert.Equal(100000D, CDec(r("amount")))
             Assert.Equal(1, CInt(r("authorised")))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AReceivedGuaranteeIsNotPassedByTheClerkWhoEnteredTheReceipt()
+        Client.Run(AddressOf GuaranteeReceiveScenario)
+    End Sub
+
+    ' A guarantee of 50000 received from another bank, entered by user 1 and passed by user 2; its receipt
+    ' is entered by user 3, who may not pass it himself (Msg0397): the row stays unpassed.
+    Private Shared Sub GuaranteeReceiveScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim acno As Double = OpenAccountAt(Br, "J22 BENEFICIARY")
+        Dim bg As New bbgreceive With {.BranchCode = Br, .Acno = acno, .RefNo = "J22R", .IssueBank = "J22 OTHER BANK", .IssueBranch = "J22 MAIN",
+            .Amount = 50000D, .CurrencyCode = "INR", .IssueDate = WorkingDate, .ExpiryDate = WorkingDate.AddMonths(6), .PeriodMOnth = 6,
+            .Operator_renamed = 1, .EntryNode = 3, .Status = 1, .EnrtyDate = WorkingDate}
+        Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERT), bg.ErrorStr)
+        Assert.True(New bbgreceive().PassIssue(bg.Auto, 2), bg.ErrorStr)
+        Dim rec As New bbgreceive
+        Assert.True(rec.GetRecord(bg.Auto))
+        rec.Status = 2 : rec.ReceiveDate = WorkingDate : rec.ReceiveAmount = 50000D : rec.ReceiveOperator = 3
+        Assert.True(rec.InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATE, True))
+
+        Dim pass As New bbgreceive
+        Assert.False(pass.PassReceive(bg.Auto, 3))
+        Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0397"), pass.ErrorStr)
+        Dim kept As New bbgreceive
+        Assert.True(kept.GetRecord(bg.Auto))
+        Assert.Equal({2, 0, 0}, {kept.Status, kept.ReceiveAuthorised, kept.ReceiveSupervisor})
     End Sub
 
     <Fact>
