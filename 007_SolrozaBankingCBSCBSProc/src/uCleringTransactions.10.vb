@@ -35,7 +35,7 @@ Partial Public Class uCleringTransactions
             dClgTrans = New dClearingTransactions
             dtList = dClgTrans.GetBank_BranchListForSlipSchd(lgBranchId, vrBkDateClgTpLst, vrClgHsLst, strLots, pCityCode, False)
             If dtList.Rows.Count <> 0 Then
-                GetStrings(dtList, "^", "|")
+                GetBank_BranchListForSlipSchd = GetStrings(dtList, "^", "|")
             Else
                 GetBank_BranchListForSlipSchd = Nothing
             End If
