@@ -556,6 +556,8 @@ x:
                 ''1 means Double Account Type
                 ''2 means Single Account Type
                 LoanInstallmentType = GetLoanInstallmentType(CDbl(drdr.Item("AcNo")))
+                DueInterestSt = 0
+                DueInterestLt = 0
                 'accounting interest on each Dr Cr entry
                 If drdr.Item("appintattran") = 1 And (drdr.Item("IntOnEMIBasis") = 0 _
                                         Or (drdr.Item("IntOnEMIBasis") = 1 And LoanInstallmentType = 1)) Then
@@ -564,8 +566,8 @@ x:
                     ' an EMI basis with installment type 1.
                     ApplyDebitInterestTillDate(WorkingDate, CDbl(drdr.Item("Acno")), 5, DueInterestSt, DueInterestLt)
                 End If
-                ' DueInterestSt and DueInterestLt are declared outside the loop, so a row that
-                ' skips accrual passes on the previous row's values.
+                ' DueInterestSt and DueInterestLt are reset for each row, so a row that skips
+                ' accrual passes 0, not the previous row's values.
                 GenerateInterestRecPayVoucher(drdr, DueInterestSt, DueInterestLt)
                 UpdateTrnLoanDetailsForRecPay(drdr)
                 ' A null recovery column is treated as 0.
