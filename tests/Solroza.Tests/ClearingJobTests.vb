@@ -42,6 +42,11 @@ Public Class ClearingJobTests
                 End If
             Next
             Insufficient = ReasonCode("FUNDS INSUFFICIENT")
+            ' A reason entered without a sub-pattern is saved with none.
+            If ReasonCode("PAYMENT STOPPED BY DRAWER") < 0 Then
+                Assert.True(New breturnreason With {.reasonhead = "PAYMENT STOPPED BY DRAWER"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+            Assert.True(ReasonCode("PAYMENT STOPPED BY DRAWER") >= 0)
         Finally
             Threading.Thread.CurrentThread.CurrentUICulture = culture
         End Try
