@@ -98,9 +98,8 @@ Partial Public Class bocc
             CancelSupervisor = IIf(IsDBNull(rsMain.Rows(0)("cancelsupervisor")), 0, rsMain.Rows(0)("cancelsupervisor"))
             CancelOperator = IIf(IsDBNull(rsMain.Rows(0)("canceloperator")), 0, rsMain.Rows(0)("canceloperator"))
             cancelnode = IIf(IsDBNull(rsMain.Rows(0)("cancelnode")), 0, rsMain.Rows(0)("cancelnode"))
-            ' Unlike most dates here, a NULL CancelDate becomes 0, not DBNull.Value. Code reading
-            ' this value has to treat 0 as "no date".
-            CancelDate = IIf(IsDBNull(rsMain.Rows(0)("CancelDate")), 0, rsMain.Rows(0)("CancelDate"))
+            ' Like the other dates here, a NULL CancelDate stays DBNull.Value.
+            CancelDate = IIf(IsDBNull(rsMain.Rows(0)("CancelDate")), DBNull.Value, rsMain.Rows(0)("CancelDate"))
             returned = IIf(IsDBNull(rsMain.Rows(0)("returned")), 0, rsMain.Rows(0)("returned"))
             ReturnReason = IIf(IsDBNull(rsMain.Rows(0)("returnreason")), "", rsMain.Rows(0)("returnreason"))
             VoucherNo = IIf(IsDBNull(rsMain.Rows(0)("voucherno")), 0, rsMain.Rows(0)("voucherno"))
