@@ -98,7 +98,7 @@ Partial Public Class bClearingTransactions
 
                                         .ShadowPenal = .ShadowPenal + LoanRecPenal
                                         blnIsRecUpd = objAcmast.LoanDetails.InsertUpdateRecord(DataUpdateEnum.Update)
-                                        blnIsRecUpd = MarkUsedAmountInDisbSchd(1)
+                                        If blnIsRecUpd Then blnIsRecUpd = MarkUsedAmountInDisbSchd(1)
                                     End With
 
                                     blnIsLoanMarked = True
@@ -198,9 +198,10 @@ Partial Public Class bClearingTransactions
         Dim objBnkPara As bBankParameters
         Dim objBranch As bBranchMaster
         Dim objCity As bCities
-        ' This starts True, so a run in which every count is zero returns True. Otherwise it holds
-        ' the result of the last voucher insert.
         Dim blnIsSucceed As Boolean = True
+        ' This starts True, so a run in which every count is zero returns True. Otherwise the
+        ' result is False when any voucher insert fails.
+        Dim blnAllDone As Boolean = True
         Dim intCnt As Short
 
 
@@ -277,6 +278,7 @@ Partial Public Class bClearingTransactions
                                     'METHOD TO INSERT OR UPDATE RECORDS IN DAILY TRANSACTIONS
                                     'FLAG VOUCHER GENERATED FOR PARTICULAR CLEARING TYPE
                                     blnIsSucceed = .InsertUpdateRecord(DataUpdateEnum.Insert)
+                                    If Not blnIsSucceed Then blnAllDone = False
                                     If blnIsSucceed = True Then
 
                                         strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0345"), intCnt, vTotClgChg(intCnt), vTotClgAmt(intCnt))
@@ -294,7 +296,7 @@ Partial Public Class bClearingTransactions
                 Next
             End If
 
-            Generate_GL_Voucher = blnIsSucceed
+            Generate_GL_Voucher = blnAllDone
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Generate_GL_Voucher", gModuleName)
