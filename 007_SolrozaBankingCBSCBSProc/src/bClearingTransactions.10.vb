@@ -422,10 +422,10 @@ Partial Public Class bClearingTransactions
 
                 End If
             Else
-                ' A missing account type rejects the entry, and Msg0373 is appended without a
+                ' A missing account type rejects the entry, and Msg0373 is appended with a
                 ' trailing "|".
                 isTrnValidForFirstEntry = False
-                ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0373")
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0373") & "|"
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "isTrnValidForFirstEntry", gModuleName)
