@@ -384,6 +384,7 @@ GO
 -- Portal applications a user may reach (dPortalInfo, numbered from 1001).
 CREATE TABLE PortalInfo (
   Code int NOT NULL,
+  ApplicationId int,
   BranchDetail varchar(255),
   Remark varchar(255),
   Status int,
