@@ -905,6 +905,17 @@ CREATE TABLE BGReceive (
 )
 GO
 
+-- The heads a received guarantee is posted to (bBGReceiveCtrl: one row, read whole; bbgreceive.PassReceive
+-- credits ReceiveGLAcNo and, for charges, ChargesPLAcno). The code names no key; the receive head keys the row.
+CREATE TABLE BGReceiveCtrl (
+  ReceiveGLAcNo numeric(18,0) NOT NULL,
+  ChargesPLAcno numeric(18,0),
+  GLAcno numeric(18,0),
+  ContraGLAcno numeric(18,0),
+  PRIMARY KEY (ReceiveGLAcNo)
+)
+GO
+
 -- Due dates of OBC/OCC bills extended (dobc, docc).
 CREATE TABLE DueDateHistory (
   BranchCode int, HistoryNo int, Type smallint, Auto int, Year smallint, OrgDueDate datetime, ExtendedDays int,

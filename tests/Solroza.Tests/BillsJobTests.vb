@@ -23,6 +23,7 @@ Public Class BillsJobTests
     Private Const BgLiabilityHead As Double = 9999001002205
     Private Const BgAssetHead As Double = 9999001002206
     Private Const BgMarginHead As Double = 9999001002207
+    Private Const BgReceiveHead As Double = 9999001002208
 
     <Fact>
     Public Sub BillsLimitsAreSetUnderABillsControl()
@@ -428,7 +429,7 @@ Public Class BillsJobTests
     End Sub
 
     ' A guarantee of 50000 received from another bank, entered by user 1 and passed by user 2; its receipt
-    ' is entered by user 3, who may not pass it himself (Msg0397): the row stays unpassed.
+    ' is entered by user 3, who may not pass it himself (Msg0397): the row stays unpassed; user 2 then passes it.
     Private Shared Sub GuaranteeReceiveScenario()
         FourDigitBranch(Br, "J22 BRANCH")
         Dim acno As Double = OpenAccountAt(Br, "J22 BENEFICIARY")
@@ -448,6 +449,22 @@ Public Class BillsJobTests
         Dim kept As New bbgreceive
         Assert.True(kept.GetRecord(bg.Auto))
         Assert.Equal({2, 0, 0}, {kept.Status, kept.ReceiveAuthorised, kept.ReceiveSupervisor})
+
+        ' User 2 passes it: the receipt is credited to the beneficiary and to the receive head of the guarantee
+        ' receive controls (entered once).
+        CreatePostingProcedures()
+        OpenHead(BgReceiveHead, "J22 BG RECEIVED", Br)
+        Dim ctrl As New bBGReceiveCtrl
+        If Not ctrl.GetRecord() Then
+            ctrl.ReceiveGLAcNo = BgReceiveHead
+            Assert.True(ctrl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim before As Decimal = Balance(acno)
+        Dim passed As New bbgreceive
+        Assert.True(passed.PassReceive(bg.Auto, 2), passed.ErrorStr)
+        Assert.True(kept.GetRecord(bg.Auto))
+        Assert.Equal({3, 1, 2}, {kept.Status, kept.ReceiveAuthorised, kept.ReceiveSupervisor})
+        Assert.Equal(before + 50000D, Balance(acno))
     End Sub
 
     <Fact>
