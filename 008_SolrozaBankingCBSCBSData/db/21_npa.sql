@@ -312,9 +312,14 @@ CREATE TABLE NPAProvisionMaster (
   BaseAmount money,
   ProvisionRate money,
   Provision money,
+  GlPlAcRef numeric(18,0),
   NpaNature smallint,
   NetAmount money,
   Status smallint,
+  ReversAmount money,
+  LastDateofRevers datetime,
+  Operator int,
+  Supervisor int,
   PRIMARY KEY (Auto)
 )
 GO

@@ -10,7 +10,8 @@ Imports Solroza.Banking.CBS.Enums
 ' SUB STANDARD, 15% of the debit balance provided, the account marked NPA), one 20 days overdue that
 ' stays standard; an SB account is refused as not a loan. A write-off of the NPA loan (bTrnWrittenOff)
 ' entered and listed for passing, refused while the type has no written-off GL, then rejected; with the
-' type's written-off head set, another passed: the loan credited and re-planned on what is left.
+' type's written-off head set, another passed: the loan credited and re-planned on what is left. The range
+' run (npaCalculation) over the loan then records its principal provision.
 Public Class NpaJobTests
 
     <Fact>
@@ -101,6 +102,10 @@ Public Class NpaJobTests
         Assert.Equal(-100000D, CDec(before("clearbalance")))
         Assert.Equal(12, CInt(before("numberofinst")))
         Assert.Equal(2, CInt(before("npacode")))
+
+        ' The range run (npaCalculation) over the loan records its provisions as marked (MarkNPA).
+        Assert.True(npa.npaCalculation(WorkingDate, LoanJobTests.LoanType, late, late, False, False, "1"))
+        Assert.NotEmpty(Rows("select auto from npaprovisionmaster where npanature = 2 and acno = " & late).Rows)
     End Sub
 
     Private Const WrittenOffGl As Double = 9999001002101
