@@ -134,7 +134,9 @@ CREATE TABLE RepoRate (
 )
 GO
 -- Debit and penal interest applied to an account to be recovered (bIntApply inserts, bSimpleInterestMaster in clsSimpleInterestMaster.vb reads and saves).
+-- dSimpleInterestMaster looks an entry up by its code, which neither writer gives: the server numbers it.
 CREATE TABLE SimpleInterestMaster (
+  Code int IDENTITY(1,1) NOT NULL,
   Auto int,
   Acno numeric(18,0),
   IntApplyDate datetime,
@@ -151,7 +153,8 @@ CREATE TABLE SimpleInterestMaster (
   Particular varchar(255),
   Status smallint,
   NpaDate datetime,
-  Npastatus int
+  Npastatus int,
+  PRIMARY KEY (Code)
 )
 GO
 -- Temporary overdraft rules per account type (bTODEntryParameter).
