@@ -578,7 +578,7 @@ x:
 
                 'Transaction unit is "Date+Branch+Account Number+TrnType" as releasing interest can also be done on partially paid amount
                 UpdateLoanFromReleaseClearing = TransObj.UpdateLoanTrnFromReleaseClearing(CInt(drdr.Item("BranchCode")), CDbl(drdr.Item("AcNo")), _
-                            CDec(drdr.Item("Amount")), RecPrinciple, RecInterest, RecPenal, RecCharges, pInstPaidDate)
+                            CDec(drdr.Item("Amount")), RecPrinciple, RecCharges, RecInterest, RecPenal, pInstPaidDate)
             Next
             objLoanRepSch = Nothing
 
