@@ -241,11 +241,9 @@ Public Class bCustomerSecDataColl
             '----------------------------------
             InitSecDataObj()
             '======================================
-            For I = 0 To UBound(arrFields) - 1
+            For I = 0 To UBound(arrFields)
                 ' Fields in each row are, in order: customer number, credit line number,
-                ' serial number, field number. Val gives 0 for a non-numeric part. The loop
-                ' never reads the last row element; for example "a|b|" splits into three
-                ' elements, and only two are read.
+                ' serial number, field number. Val gives 0 for a non-numeric part.
                 arrVal = Split(arrFields(I), "^")    ' values for each field
                 ' load the temporary property with values 
                 ' from the current field of the field array.
@@ -290,7 +288,7 @@ Public Class bCustomerSecDataColl
             '----------------------------------
             InitSecDataObj()
             '======================================
-            For I = 0 To UBound(arrFields) - 1
+            For I = 0 To UBound(arrFields)
                 arrVal = Split(arrFields(I), "^")    ' values for each field
                 ' load the temporary property with values 
                 ' from the current field of the field array.

@@ -127,8 +127,8 @@ Public Class bInsSlabDtlColl
     End Function
     ''' <summary>
     ''' Records are split on "|" and fields on "^". The field order is account, limit number,
-    ''' security code, security serial and slab serial. The last split element is skipped, so the
-    ''' list must end with "|". Records that GetRecord cannot find are dropped.
+    ''' security code, security serial and slab serial. Records that GetRecord cannot find are
+    ''' dropped.
     ''' </summary>
     Private Sub FillCollection(ByRef strList As String)
         Try
@@ -138,7 +138,7 @@ Public Class bInsSlabDtlColl
             Call RemoveContents()
             If strList = vbNullString Then Exit Sub
             arr = Split(strList, "|")
-            For i = 0 To UBound(arr) - 1
+            For i = 0 To UBound(arr)
                 InsSlabDtlObj = New bInsuranceSlabDetails
                 strRecord = Split(arr(i), "^")
                 If InsSlabDtlObj.GetRecord(Val(strRecord(0)), CShort(Val(strRecord(1))), CShort(Val(strRecord(2))), CShort(Val(strRecord(3))), CShort(Val(strRecord(4)))) Then

@@ -167,9 +167,8 @@ Partial Public Class bInsuranceSlablDtlColl
             'Split array
             strIndex = Split(strList, "|")
             'Then add the data into the collection
-            For i = 0 To UBound(strIndex) - 1
-                ' The loop stops at UBound - 1, so the text after the last | is never read. CShort
-                ' throws on text that is not a number in the Short range.
+            For i = 0 To UBound(strIndex)
+                ' CShort throws on text that is not a number in the Short range.
                 lngCode = CShort(strIndex(i))
                 ' Codes of 0 or below are skipped.
                 If lngCode > 0 Then

@@ -148,10 +148,8 @@ Public Class bIntroducerColl
             If strList = "" Then GoTo ExitSub
 
             StrLotFields = Split(strList, "|")
-            ' The piece after the last "|" is skipped, so each record must end with "|": "r1|r2|"
-            ' splits into three pieces and adds two. Each record needs at least five "^"-separated
-            ' fields.
-            For i = 0 To UBound(StrLotFields) - 1
+            ' Each record needs at least five "^"-separated fields.
+            For i = 0 To UBound(StrLotFields)
 
                 strTemp = Split(StrLotFields(i), "^")
                 ret = Add(strTemp(0), strTemp(1), strTemp(2), strTemp(3), strTemp(4))

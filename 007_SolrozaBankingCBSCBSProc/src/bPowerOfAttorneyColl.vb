@@ -125,10 +125,8 @@ Partial Public Class bPowerOfAttorneyColl
 
             arrCenturns = Split(strList, "|")
 
-            ' The record list ends with a trailing "|", so Split leaves an empty last element and
-            ' the loop stops one short of UBound. For example, "a^..|b^..|" splits into three
-            ' elements and only indexes 0 and 1 are read.
-            For intCenturns = 0 To UBound(arrCenturns) - 1
+            ' GetStrings leaves no "|" after the last record, so every element is a record.
+            For intCenturns = 0 To UBound(arrCenturns)
                 curVals = Split(arrCenturns(intCenturns), "^")
                 ' Field order in each record is Name, AutoID, BranchCode, AcNo, Limit,
                 ' Designation, ExpiryDate, Status, EffectiveDate. Val turns non-numeric text into

@@ -125,9 +125,8 @@ Public Class bSecurityDataColl
             If (strList = "") Then Exit Sub
             strRows = Split(strList, "|")
             InitSecDataObj()
-            ' The list ends with a "|", so Split yields one empty piece at the end, which the loop
-            ' skips. For example, "a^b|c^d|" splits into 3 pieces and only 2 rows are read.
-            For Index = 0 To UBound(strRows) - 1
+            ' GetStrings leaves no "|" after the last row, so every piece of the split is a row.
+            For Index = 0 To UBound(strRows)
                 aRecord = Split(strRows(Index), "^")
                 With SecDataObj
                     If (.GetRecord(Val(aRecord(0)), Val(aRecord(1)), _
@@ -153,7 +152,7 @@ Public Class bSecurityDataColl
             If (strList = "") Then Exit Sub
             strRows = Split(strList, "|")
             InitSecDataObj()
-            For Index = 0 To UBound(strRows) - 1
+            For Index = 0 To UBound(strRows)
                 aRecord = Split(strRows(Index), "^")
                 With SecDataObj
                     ' This list carries no serial column, so the fourth field is the field number

@@ -121,11 +121,10 @@ Public Class bSuretyAccountColl
             RemoveContents()
             If strList = "" Then Exit Sub
             strData = Split(strList, "|")
-            ' The last element after the final "|" is skipped, so every record must end with "|".
-            For lngCnt = 0 To UBound(strData) - 1
+            For lngCnt = 0 To UBound(strData)
                 strSplit = Split(strData(lngCnt), "^")
                 ' Fields are Auto, branch, account, surety code, status. For example,
-                ' "7^2^1001^45^0|" gives Auto "7", branch 2, account 1001, surety 45, status 0.
+                ' "7^2^1001^45^0" gives Auto "7", branch 2, account 1001, surety 45, status 0.
                 ' Val turns a non-numeric field into 0.
                 blnRet = Add(strSplit(0), Val(strSplit(1)), Val(strSplit(2)), _
                 Val(strSplit(3)), Val(strSplit(4)))

@@ -133,9 +133,8 @@ Public Class bTrnFwdClgMultipleCrColl
             If strList = "" Then Exit Sub
 
             strRecords = Split(strList, "|")
-            ' The piece after the final "|" is never read, so for "3|7|" the entries 3 and 7
-            ' are loaded.
-            For intCount = 0 To UBound(strRecords) - 1
+            ' For "3|7" the entries 3 and 7 are loaded.
+            For intCount = 0 To UBound(strRecords)
                 lNo = CShort(strRecords(intCount))
                 ' A fresh object is made before each Add, so each position holds its own
                 ' entry.

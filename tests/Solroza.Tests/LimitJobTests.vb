@@ -124,6 +124,13 @@ Public Class LimitJobTests
         Dim data As New bSecurityData
         Assert.True(data.GetRecord(LoanJobTests.Br, adv, 1, 1, 99))
         Assert.Equal(70000D, data.ValueN)
+        ' The limit's security list (bSecurityDataColl), whole and by serial, holds that one field row.
+        Dim secs As New bSecurityDataColl
+        secs.GetRecords(adv, 1)
+        Assert.Equal(1S, secs.Count)
+        Assert.Equal(70000D, secs.Item(1).ValueN)
+        secs.GetRecords(adv, 1, 1S)
+        Assert.Equal(1S, secs.Count)
         Assert.True(lmt.GetRecord(adv, 1))
         Assert.Equal({60000D, 70000D, 63000D}, {lmt.Amount, lmt.StockValue, lmt.DrawingPower})
 
