@@ -233,9 +233,7 @@ Public Class bCustomerRemarksColl
                                 End If
 
                                 If .Item(xCount).Status <> objMainRemarks.Item(xCount).Status Then
-                                    ' The descriptions are fixed text, whatever the two Status
-                                    ' values are.
-                                    objHist.AddChanges(.Item(xCount).BranchCode, pBatchID, "CustomerRemarks", "Status", objMainRemarks.Item(xCount).Status, "Old Status : Active", .Item(xCount).Status, "New Status : Deleted", lgCustNo, 0, dtEffective, lngUserID, 0, 0, 0, DBNull.Value, objActiveRemarks.AutoID, 0, Nothing, Nothing)
+                                    objHist.AddChanges(.Item(xCount).BranchCode, pBatchID, "CustomerRemarks", "Status", objMainRemarks.Item(xCount).Status, "Old Status : " & objMainRemarks.Item(xCount).Status, .Item(xCount).Status, "New Status : " & .Item(xCount).Status, lgCustNo, 0, dtEffective, lngUserID, 0, 0, 0, DBNull.Value, objActiveRemarks.AutoID, 0, Nothing, Nothing)
                                 End If
                             End If
                         End If
