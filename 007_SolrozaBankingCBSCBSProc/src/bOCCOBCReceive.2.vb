@@ -253,14 +253,14 @@ Partial Public Class bOCCOBCReceive
                 ' The posting route depends on ReceiveBy: DD receipts post account entries,
                 ' clearing receipts run advice clearing. Any other value only saves the rows.
                 If ReceiveBy = EnumClass.ReceiveByEnum.DD Then
-                    InsertUpdateRecord = fPostAcEntriesForDDClr(operDate)
+                    If InsertUpdateRecord = True Then InsertUpdateRecord = fPostAcEntriesForDDClr(operDate)
                     If InsertUpdateRecord = True Then
                         InsertUpdateRecord = fMarkOCCOBCRecAuthorised(BranchCode, BatchNo, operDate, False, False, False)
                     End If
 
                 ElseIf ReceiveBy = EnumClass.ReceiveByEnum.Clearing Then
 
-                    InsertUpdateRecord = fExecAdvClr(operDate)
+                    If InsertUpdateRecord = True Then InsertUpdateRecord = fExecAdvClr(operDate)
                     If InsertUpdateRecord = True Then
                         InsertUpdateRecord = fMarkOCCOBCRecAuthorised(BranchCode, BatchNo, operDate, False, False, False)
                     End If

@@ -25,8 +25,7 @@ Partial Public Class bPowerOfAttorneyColl
     End Property
 
     ''' <summary>
-    ''' An index past the end returns a blank bPowerOfAttorney instead of raising an error. Save
-    ''' depends on this: entries beyond the stored list are compared against an empty object.
+    ''' An index past the end returns a blank bPowerOfAttorney instead of raising an error.
     ''' </summary>
     Public Function Item(ByRef Index As Object) As bPowerOfAttorney
         'used when referencing an element in the collection
@@ -126,10 +125,8 @@ Partial Public Class bPowerOfAttorneyColl
 
             arrCenturns = Split(strList, "|")
 
-            ' The record list ends with a trailing "|", so Split leaves an empty last element and
-            ' the loop stops one short of UBound. For example, "a^..|b^..|" splits into three
-            ' elements and only indexes 0 and 1 are read.
-            For intCenturns = 0 To UBound(arrCenturns) - 1
+            ' GetStrings leaves no "|" after the last record, so every element is a record.
+            For intCenturns = 0 To UBound(arrCenturns)
                 curVals = Split(arrCenturns(intCenturns), "^")
                 ' Field order in each record is Name, AutoID, BranchCode, AcNo, Limit,
                 ' Designation, ExpiryDate, Status, EffectiveDate. Val turns non-numeric text into
@@ -174,7 +171,6 @@ Partial Public Class bPowerOfAttorneyColl
             objNewPowerOfAttorney = New bPowerOfAttorney
             objChangeHistory = New bChangeHistory
             objRunningNumbers = New bRunningNumbers
-            objPowerOfAttorneyOrig = New bPowerOfAttorneyColl
             fDate = Nothing
 
 
@@ -187,9 +183,9 @@ Partial Public Class bPowerOfAttorneyColl
                 Next
             End If
 
-            ' The originals are loaded after the optional delete above, so when mIsDelExisting is
-            ' True they reflect the stored state after that delete.
-            objPowerOfAttorneyOrig.GetRecords(dblAcNo)
+            ' Item i of the originals is the stored row of item i in this collection, read by its
+            ' AutoID.
+            objPowerOfAttorneyOrig = AlignStored()
 
             If RecordChanges = True Then
                 ' One running number is taken for the whole save, and every change-history entry
@@ -201,21 +197,20 @@ Partial Public Class bPowerOfAttorneyColl
             With mcolPowerOfAttorney
                 For lngCounter = 1 To .Count
                     'records that already exist are updated when changed,
-                    'new ones are inserted
-                    If .Item(lngCounter).AutoID <> 0 Then
+                    'new ones are inserted, and so is every one when the stored rows were deleted above
+                    If .Item(lngCounter).AutoID <> 0 And Not mIsDelExisting Then
                         fDate = FetchWorkingDate(.Item(lngCounter).BranchCode) 'that is the effective working date for this particular branch
                         ' The same object is reused for every row, so the stored record is loaded
                         ' into it before its fields are overwritten with the edited values.
                         objNewPowerOfAttorney.GetRecord(.Item(lngCounter).BranchCode, .Item(lngCounter).AutoID)
 
-                        ' Rows are matched to the originals by position, so the collection must
-                        ' still be in the order GetRecords loaded it. Only these five fields
-                        ' decide whether the row is updated; EffectiveDate is written and logged
-                        ' here but does not trigger an update on its own.
+                        ' Each row is compared with its own stored row. Only these six fields
+                        ' decide whether the row is updated.
                         If .Item(lngCounter).Name <> objPowerOfAttorneyOrig.Item(lngCounter).Name Or
                         .Item(lngCounter).Limit <> objPowerOfAttorneyOrig.Item(lngCounter).Limit Or
                         .Item(lngCounter).Designation <> objPowerOfAttorneyOrig.Item(lngCounter).Designation Or
                         .Item(lngCounter).ExpiryDate <> objPowerOfAttorneyOrig.Item(lngCounter).ExpiryDate Or
+                        .Item(lngCounter).EffectiveDate <> objPowerOfAttorneyOrig.Item(lngCounter).EffectiveDate Or
                         .Item(lngCounter).Status <> objPowerOfAttorneyOrig.Item(lngCounter).Status Then
 
                             objNewPowerOfAttorney.AutoID = .Item(lngCounter).AutoID
@@ -295,6 +290,22 @@ Partial Public Class bPowerOfAttorneyColl
             objChangeHistory = Nothing
             objRunningNumbers = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' The stored row of each entry, in this collection's order, read by its AutoID. An entry
+    ''' without an AutoID gets a blank object.
+    ''' </summary>
+    Private Function AlignStored() As bPowerOfAttorneyColl
+        Dim aligned As New bPowerOfAttorneyColl
+        Dim i As Short
+        Dim objStored As bPowerOfAttorney
+        For i = 1 To Me.Count
+            objStored = New bPowerOfAttorney
+            If Item(i).AutoID <> 0 Then objStored.GetRecord(Item(i).BranchCode, Item(i).AutoID)
+            aligned.mcolPowerOfAttorney.Add(objStored)
+        Next
+        Return aligned
     End Function
 
     Public Overloads Sub Dispose() Implements IDisposable.Dispose

@@ -108,10 +108,13 @@ Public Class bTrnFwdClgMultipleCrColl
         Try
             dTrnFwdClgMulCrList = New Solroza.Banking.CBS.CBSData.dTrnForwardClgMultipleCredit
             Dim strList As String = GetStrings(dTrnFwdClgMulCrList.GetList(BranchID, lRecNo, vTrnDate), "^", "|")
-            ' An empty list skips FillCollection, so entries from an earlier load are kept.
+            ' An empty list skips FillCollection, so entries from an earlier load are removed here.
             If strList <> "" Then
                 FillCollection((BranchID), strList, (lRecNo), (vTrnDate))
+            Else
+                RemoveContents()
             End If
+            GetRecords = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetRecords", g_modName)
@@ -130,9 +133,8 @@ Public Class bTrnFwdClgMultipleCrColl
             If strList = "" Then Exit Sub
 
             strRecords = Split(strList, "|")
-            ' The piece after the final "|" is never read, so for "3|7|" the entries 3 and 7
-            ' are loaded.
-            For intCount = 0 To UBound(strRecords) - 1
+            ' For "3|7" the entries 3 and 7 are loaded.
+            For intCount = 0 To UBound(strRecords)
                 lNo = CShort(strRecords(intCount))
                 ' A fresh object is made before each Add, so each position holds its own
                 ' entry.

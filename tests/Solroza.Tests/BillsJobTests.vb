@@ -11,7 +11,8 @@ Imports Solroza.Banking.CBS.Enums
 ' verified (a bill without a lorry receipt is refused); an outward bill despatched, its proceeds received
 ' and realised with commission (a receipt not matching the bills' net total is refused); two inward bills booked under an inward (IBC)
 ' control (one without the sending party is refused). A bank guarantee of 100000 with 10% margin issued
-' under a guarantee limit, extended by 3 months and closed, each step passed by a second user.
+' under a guarantee limit, extended by 3 months and closed, each step passed by a second user. A guarantee
+' received from another bank is not passed by the clerk who entered its receipt.
 Public Class BillsJobTests
 
     Private Const Br As Integer = 1022
@@ -22,6 +23,7 @@ Public Class BillsJobTests
     Private Const BgLiabilityHead As Double = 9999001002205
     Private Const BgAssetHead As Double = 9999001002206
     Private Const BgMarginHead As Double = 9999001002207
+    Private Const BgReceiveHead As Double = 9999001002208
 
     <Fact>
     Public Sub BillsLimitsAreSetUnderABillsControl()
@@ -192,6 +194,34 @@ Public Class BillsJobTests
         Assert.Equal(CInt(EnumClass.OBCStatus.OBCStatusRealised), CInt(done.Rows(0)("status")))
     End Sub
 
+    <Fact>
+    Public Sub AReceiveBatchReadsBackItsReturnedBill()
+        Client.Run(AddressOf ReturnedBillScenario)
+    End Sub
+
+    ' A receive batch (number 9922) holding one bill returned with return code 3 and return charges of
+    ' 12.75, as the receive screen saves it: opened again, the batch's bill is still returned, with its
+    ' code and its charges to the paisa.
+    Private Shared Sub ReturnedBillScenario()
+        Dim data As New dOCCOBCReceive
+        Dim saved As DataTable = data.GetList(Br, 9922)
+        If saved.Rows.Count = 0 Then
+            Dim row As DataRow = saved.NewRow
+            row("BatchNo") = 9922 : row("ReceiveBy") = 0 : row("ReceiveDate") = WorkingDate : row("BaseType") = 5
+            row("BranchCode") = Br : row("BillType") = 1 : row("OccObcNo") = 1 : row("ReceiveYear") = Year(WorkingDate)
+            row("OCCAmount") = 5000D : row("CreditAmount") = 5000D : row("Returned") = 1 : row("ReturnCode") = 3
+            row("ReturnCharges") = 12.75D : row("ReceiveAmount") = 0D : row("Status") = 0 : row("GLAccount") = 999
+            saved.Rows.Add(row)
+            Assert.True(data.InsertUpdateRecord(saved))
+        End If
+        Dim rec As New bOCCOBCReceive
+        Assert.True(rec.GetRecord(Br, 9922), rec.ErrorStr)
+        Assert.Equal(1S, rec.vColRecBatch.Count)
+        Assert.Equal(1, rec.vColRecBatch.Item(1).Returned)
+        Assert.Equal(3L, rec.vColRecBatch.Item(1).ReturnCode)
+        Assert.Equal(12.75, rec.vColRecBatch.Item(1).ReturnCharges)
+    End Sub
+
     ' The receive screen: proceeds of one bill collected by branch 1001, advised today.
     Private Shared Function NewReceipt(ByVal control As bBillsControl, ByVal number As Integer, ByVal year As Short, ByVal amount As Decimal) As bOCCOBCReceive
         Dim rec As New bOCCOBCReceive With {.OperationType = EnumClass.OCCOBCReceiveOperations.OCCOBCReceiveAdd, .BranchCode = Br,
@@ -295,6 +325,7 @@ Public Class BillsJobTests
 
     ' A cheque of 4000 drawn on a customer of the branch, sent by another bank for collection (base type 7,
     ' ICC), booked and passed by a second user: the drawer's account is debited and the bills head credited.
+    ' A second cheque above the drawer's remaining funds is booked but refused at the pass.
     Private Shared Sub IccScenario()
         CreatePostingProcedures()
         FourDigitBranch(Br, "J22 BRANCH")
@@ -328,6 +359,26 @@ Public Class BillsJobTests
         Assert.Equal(4000D, passed.CreditAmount)
         Assert.Equal(drawer - 4000D, Balance(acno))
         Assert.Equal(bills + 4000D, Balance(BillsHead, True))
+
+        ' A second cheque of 50000 on the same drawer, now holding 6000: the pass is refused for the
+        ' shortfall, and neither the row nor the books change.
+        Dim big As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBooking, .BranchCode = Br, .iccType = control.Code,
+            .BaseType = control.BaseType, .ICCDate = WorkingDate, .DraweeonOwnBranch = 1, .AccountNumber = acno, .chqddindicator = 2,
+            .chqddalpha = "J", .chqddnumber = "504", .chqdddate = WorkingDate, .CreditAmount = 50000D, .pay = "J22 PAYEE",
+            .bywhom = "J22 COURIER", .recbank = 999999, .sendbank = "J22 OTHER BANK", .nodenumber = 3, .Operator_Renamed = 1}
+        Assert.True(big.IsValid(), big.ErrorStr)
+        Assert.True(big.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), big.ErrorStr)
+        drawer = Balance(acno) : bills = Balance(BillsHead, True)
+        Dim refuse As New bicc With {.OperationType = EnumClass.EnICCOperationType.ICCBookingAuthorise}
+        Assert.True(refuse.GetRecord(Br, control.Code, big.ICCNumber, yr), refuse.ErrorStr)
+        refuse.Supervisor = 2
+        Assert.False(refuse.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.Contains("Balance Short", refuse.ErrorStr)
+        Dim unpassed As New bicc
+        Assert.True(unpassed.GetRecord(Br, control.Code, big.ICCNumber, yr))
+        Assert.Equal(0S, unpassed.isBookingAuthorised)
+        Assert.Equal(drawer, Balance(acno))
+        Assert.Equal(bills, Balance(BillsHead, True))
     End Sub
 
     <Fact>
@@ -370,6 +421,50 @@ Public Class BillsJobTests
             Assert.Equal(100000D, CDec(r("amount")))
             Assert.Equal(1, CInt(r("authorised")))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AReceivedGuaranteeIsNotPassedByTheClerkWhoEnteredTheReceipt()
+        Client.Run(AddressOf GuaranteeReceiveScenario)
+    End Sub
+
+    ' A guarantee of 50000 received from another bank, entered by user 1 and passed by user 2; its receipt
+    ' is entered by user 3, who may not pass it himself (Msg0397): the row stays unpassed; user 2 then passes it.
+    Private Shared Sub GuaranteeReceiveScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim acno As Double = OpenAccountAt(Br, "J22 BENEFICIARY")
+        Dim bg As New bbgreceive With {.BranchCode = Br, .Acno = acno, .RefNo = "J22R", .IssueBank = "J22 OTHER BANK", .IssueBranch = "J22 MAIN",
+            .Amount = 50000D, .CurrencyCode = "INR", .IssueDate = WorkingDate, .ExpiryDate = WorkingDate.AddMonths(6), .PeriodMOnth = 6,
+            .Operator_renamed = 1, .EntryNode = 3, .Status = 1, .EnrtyDate = WorkingDate}
+        Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.INSERT), bg.ErrorStr)
+        Assert.True(New bbgreceive().PassIssue(bg.Auto, 2), bg.ErrorStr)
+        Dim rec As New bbgreceive
+        Assert.True(rec.GetRecord(bg.Auto))
+        rec.Status = 2 : rec.ReceiveDate = WorkingDate : rec.ReceiveAmount = 50000D : rec.ReceiveOperator = 3
+        Assert.True(rec.InsertUpdateRecord(EnumClass.DataUpdateEnum.UPDATE, True))
+
+        Dim pass As New bbgreceive
+        Assert.False(pass.PassReceive(bg.Auto, 3))
+        Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0397"), pass.ErrorStr)
+        Dim kept As New bbgreceive
+        Assert.True(kept.GetRecord(bg.Auto))
+        Assert.Equal({2, 0, 0}, {kept.Status, kept.ReceiveAuthorised, kept.ReceiveSupervisor})
+
+        ' User 2 passes it: the receipt is credited to the beneficiary and to the receive head of the guarantee
+        ' receive controls (entered once).
+        CreatePostingProcedures()
+        OpenHead(BgReceiveHead, "J22 BG RECEIVED", Br)
+        Dim ctrl As New bBGReceiveCtrl
+        If Not ctrl.GetRecord() Then
+            ctrl.ReceiveGLAcNo = BgReceiveHead
+            Assert.True(ctrl.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim before As Decimal = Balance(acno)
+        Dim passed As New bbgreceive
+        Assert.True(passed.PassReceive(bg.Auto, 2), passed.ErrorStr)
+        Assert.True(kept.GetRecord(bg.Auto))
+        Assert.Equal({3, 1, 2}, {kept.Status, kept.ReceiveAuthorised, kept.ReceiveSupervisor})
+        Assert.Equal(before + 50000D, Balance(acno))
     End Sub
 
     <Fact>
