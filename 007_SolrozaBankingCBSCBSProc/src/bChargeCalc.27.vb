@@ -120,7 +120,7 @@ Partial Public Class bChargeCalc
                     ' With a block size, mTotalAmount is still the gross count here, so the
                     ' per-unit charge ignores Free.
                     If Not IsDBNull(rsSlab.Item("PerUnitCharge")) AndAlso rsSlab.Item("PerUnitCharge") > 0 Then
-                        mTotalCharges = mTotalAmount * IIf(IsDBNull(rsSlab.Item("PerUnitCharge")), 0, rsSlab.Item("PerUnitCharge"))
+                        mTotalCharges = mTotalAmount * rsSlab.Item("PerUnitCharge")
                     End If
                     ' When the unit count is positive and a Percentage or block rate is set, that
                     ' rate replaces the per-unit charge worked out above.

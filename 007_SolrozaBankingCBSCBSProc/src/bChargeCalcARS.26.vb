@@ -111,7 +111,7 @@ Partial Public Class bChargeCalcARS
                     ' Example: 12 operations, no blocks, Free 2 and PerUnitCharge 15 give 10 * 15
                     ' = 150. A block or percentage charge computed below replaces this amount.
                     If Not IsDBNull(rsSlabRow.Item("PerUnitCharge")) AndAlso rsSlabRow.Item("PerUnitCharge") > 0 Then
-                        lChargeAmt = lOperationsInYear * IIf(IsDBNull(rsSlabRow.Item("PerUnitCharge")), 0, rsSlabRow.Item("PerUnitCharge"))
+                        lChargeAmt = lOperationsInYear * rsSlabRow.Item("PerUnitCharge")
                     End If
                     If lNoOfUnits > 0 Then
                         If IsDBNull(rsSlabRow.Item("Percentage")) OrElse rsSlabRow.Item("Percentage") <= 0 Then
