@@ -108,12 +108,8 @@ Public Class bTrnFwdClgMultipleCrColl
         Try
             dTrnFwdClgMulCrList = New Solroza.Banking.CBS.CBSData.dTrnForwardClgMultipleCredit
             Dim strList As String = GetStrings(dTrnFwdClgMulCrList.GetList(BranchID, lRecNo, vTrnDate), "^", "|")
-            ' An empty list skips FillCollection, so entries from an earlier load are removed here.
-            If strList <> "" Then
-                FillCollection((BranchID), strList, (lRecNo), (vTrnDate))
-            Else
-                RemoveContents()
-            End If
+            ' FillCollection first removes the entries of an earlier load, also for an empty list.
+            FillCollection((BranchID), strList, (lRecNo), (vTrnDate))
             GetRecords = True
 
         Catch ex As Exception
