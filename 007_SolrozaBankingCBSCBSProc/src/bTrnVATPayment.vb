@@ -475,11 +475,7 @@ Public Class bTrnVatPayment
                 Else
                     .TrnType = TransactionTypeEnum.Transfer
                 End If
-                If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
-                    Return True
-                Else
-                    Return False
-                End If
+                Return .InsertUpdateRecord(DataUpdateEnum.Insert)
             End With
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PostAcEntryforVATGovPay", gModuleName)
@@ -492,19 +488,15 @@ Public Class bTrnVatPayment
     ''' </summary>
     Public Function InsUpdPayToGov(ByVal pStartDate As Object, ByVal pEndDate As Object, ByVal branchCode As Integer) As Boolean
         Dim lgData As dTDSMaster
-        Dim lgPosted As Boolean
         Try
             lgData = New dTDSMaster
 
             ' PaymentMode 2 selects the BCPO path, which posts with the debit entry and the
             ' GovtChallan transaction type.
             If Me.PaymentMode = 2 Then
-                lgPosted = Me.PostAcEntryforVATGovPay(True)
+                If Me.PostAcEntryforVATGovPay(True) = False Then Return False
             Else
-                lgPosted = Me.PostAcEntryforVATGovPay(False)
-            End If
-            If lgPosted = False Then
-                Return False
+                If Me.PostAcEntryforVATGovPay(False) = False Then Return False
             End If
 
             ' This call runs only when PostAcEntryforVATGovPay succeeded.
