@@ -219,8 +219,8 @@ Public Class bNPAIntMaster
 	''' </summary>
 	Private Sub FillRs()
 		Try
-			' Writes the row just added to the loaded table, otherwise row 0.
-			If dr Is Nothing OrElse dr.Table IsNot rsMain OrElse dr.RowState <> DataRowState.Added Then dr = rsMain.Rows(0)
+			' Always writes row 0, where an insert puts its new row.
+			dr = rsMain.Rows(0)
 			dr("Auto") = IIf(Auto_Renamed = 0, 0, Auto_Renamed)
 			dr("AcNo") = IIf(Acno = 0, System.DBNull.Value, Acno)
 			dr("ApplyDate") = ApplyDate
@@ -387,7 +387,7 @@ Public Class bNPAIntMaster
 				' left as set by the caller.
 				rsMain = g_dbu.GetRecord(Auto_Renamed, Nothing)
 				dr = rsMain.NewRow
-				rsMain.Rows.Add(dr)
+				rsMain.Rows.InsertAt(dr, 0)
 			End If
 			' In update mode, this changes the record last loaded by GetRecord or getRecordTop.
 			FillRs()
