@@ -137,7 +137,6 @@ Partial Public Class bIntroducer
     ''' </summary>
     Private Sub FillRs()
         Try
-            If dr Is Nothing Then dr = rsMain.Rows(0)
             dr.Item("BranchCode") = IIf(BranchCode = 0, DBNull.Value, BranchCode)
             dr.Item("Acno") = IIf(Acno = 0, DBNull.Value, Acno)
             dr.Item("Name") = IIf(Name = "", DBNull.Value, Name)
