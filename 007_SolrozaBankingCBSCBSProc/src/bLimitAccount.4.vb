@@ -161,12 +161,10 @@ Partial Public Class bLimitAccount
                         objbTODEntryParameter = New bTODEntryParameter
                         If objbTODEntryParameter.GetRecord(LimitAc.AcType) Then
                             RateOfIntForTOD = objbTODEntryParameter.TotalLimitPer
-                            If Not IsDateNull(strIssueDate) Then
-                                AmountTotalLimit = GetAcTotalLimit(Acno, CDate(strIssueDate), True)
-                                PresentlyAvailableAmount = GetAcTotalLimit(Acno, CDate(strIssueDate), False)
-                            End If
                             objDlimitAccount = New dLimitAccount
                             If RateOfIntForTOD > 0 AndAlso Not IsDateNull(strIssueDate) Then
+                                AmountTotalLimit = GetAcTotalLimit(Acno, CDate(strIssueDate), True)
+                                PresentlyAvailableAmount = GetAcTotalLimit(Acno, CDate(strIssueDate), False)
                                 ' TOD cap as a percent of the presently available amount. Example:
                                 ' available 100000 at 10 gives a cap of 10000; existing total 8000
                                 ' plus Amount 3000 gives 11000, which exceeds the cap. With
