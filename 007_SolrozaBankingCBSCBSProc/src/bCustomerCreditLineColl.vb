@@ -56,12 +56,9 @@ Public Class bCustomerCreditLineColl
 
         ' Each line's key is the count before adding plus one, as text. With 3 lines held, the new
         ' key is "4". If a line already holds that key, the next unused number is taken instead.
-        Dim lCrLineNo As Short = Count + 1
+        Dim lCrLineNo As Short = NextFreeKey(mcolCustCrColl)
         Dim objCustCR As bCustomerCreditLine
         Try
-            Do While mcolCustCrColl.Contains(CStr(lCrLineNo))
-                lCrLineNo += 1
-            Loop
             objCustCR = New bCustomerCreditLine
 
             With objCustCR

@@ -80,10 +80,7 @@ Public Class bCustomerNomineeColl
 
             ' The key is normally the new position as text. With two entries, the third gets key "3".
             ' A number already in use as a key is skipped.
-            lngMaxNum = Count + 1
-            Do While mcolCustNominees.Contains(CStr(lngMaxNum))
-                lngMaxNum = lngMaxNum + 1
-            Loop
+            lngMaxNum = NextFreeKey(mcolCustNominees)
 
             With MyCustomerNominee
                 .AutoID = MyCustNominee.AutoID

@@ -66,10 +66,7 @@ Public Class bCustomerRemarksColl
         Dim objTemp As bCustomerRemarks
         Dim xCount As Short
 
-        xCount = Count + 1
-        Do While mcolRemarks.Contains(CStr(xCount))
-            xCount = xCount + 1
-        Loop
+        xCount = NextFreeKey(mcolRemarks)
 
         Try
             objTemp = New bCustomerRemarks

@@ -149,10 +149,7 @@ Public Class bCustomerSecDataColl
             I_SecurityObj = New bCustomerSecurityData
             ' The key starts at the current count plus one, for example "3" when two items are
             ' held, and moves up past any key that is already in use.
-            iCtrIndex = CType(Me.Count + 1, Short)
-            Do While mcolSecDataColl.Contains(CStr(iCtrIndex))
-                iCtrIndex = CType(iCtrIndex + 1, Short)
-            Loop
+            iCtrIndex = CType(NextFreeKey(mcolSecDataColl), Short)
             With I_SecurityObj
                 '------------------------------------------
                 .CustNo = SecDataObj.CustNo

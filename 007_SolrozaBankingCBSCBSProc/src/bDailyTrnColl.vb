@@ -62,10 +62,7 @@ Public Class bDailyTrnColl
             Dim vNewRecNo As Short
             Dim mDailyTransObj As New bDailyTransactions
 
-            vNewRecNo = Count + 1
-            Do While mcolDailyTrn.Contains(CStr(vNewRecNo))
-                vNewRecNo = vNewRecNo + 1
-            Loop
+            vNewRecNo = NextFreeKey(mcolDailyTrn)
             ' The collection stores MyObjDailyTrn itself. Call NewDailyTrnInit before filling the
             ' next item, or the same object is added twice.
             mDailyTransObj = MyObjDailyTrn

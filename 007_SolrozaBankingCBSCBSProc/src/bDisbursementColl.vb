@@ -57,10 +57,7 @@ Public Class bDisbursementColl
 		
 		Try
 			
-			lCount = Count + 1
-			Do While mcolDisbColl.Contains(CStr(lCount))
-				lCount = lCount + 1
-			Loop
+			lCount = NextFreeKey(mcolDisbColl)
 			objNewMember = New bDisbursementSchedule
 			With objNewMember
 				.Acno = pAcNo

@@ -72,10 +72,7 @@ Public Class bGuardianColl
 
             objItem = New iGuardian
             ' For example, with 3 items the new item's key is "4".
-            ItemCount = Count() + 1
-            Do While mcolGuardian.Contains(CStr(ItemCount))
-                ItemCount = ItemCount + 1
-            Loop
+            ItemCount = NextFreeKey(mcolGuardian)
             objItem = New iGuardian
             With objItem
                 .Auto = pAuto

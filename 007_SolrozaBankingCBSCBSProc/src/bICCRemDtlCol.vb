@@ -73,10 +73,7 @@ Public Class bICCRemDtlCol : Inherits BusinessCommon : Implements IEnumerable
 
 			' The key is Count + 1 as text, e.g. "4" for the fourth entry, or the next number no
 			' entry holds.
-			l_Index = Count + 1
-			Do While mColICCRem.Contains(CStr(l_Index))
-				l_Index = l_Index + 1
-			Loop
+			l_Index = NextFreeKey(mColICCRem)
 			With l_BillPayment
 				.BatchNo = pBatchNo
 				.cType1 = pCType

@@ -86,10 +86,7 @@ Public Class bInsSlabDtlColl
     Public Function Add() As Boolean
         Try
             Dim Index As Short
-            Index = Count() + 1
-            Do While mcolInsuranceSlabDtl.Contains(CStr(Index))
-                Index = Index + 1
-            Loop
+            Index = NextFreeKey(mcolInsuranceSlabDtl)
             mcolInsuranceSlabDtl.Add(InsSlabDtlObj, CStr(Index))
             Return True
         Catch ex As Exception

@@ -80,10 +80,7 @@ Partial Public Class bInsuranceSlablDtlColl
         Try
             If Not IsNothing(IsNewCustSecLine) Then blnNewCstSecLine = IsNewCustSecLine
             'Get New Code Key
-            lngNewKey = Count + 1
-            Do While mcolInsuranceSlabDtl.Contains(CStr(lngNewKey))
-                lngNewKey = lngNewKey + 1
-            Loop
+            lngNewKey = NextFreeKey(mcolInsuranceSlabDtl)
             NewMember = MyObjInsSlabDtl
             'Add the New Member To The Collection
             mcolInsuranceSlabDtl.Add(NewMember, CStr(lngNewKey))

@@ -77,10 +77,7 @@ Public Class bIntroducerColl
 
         Try
             objIntroducer = New iIntroducer
-            iLotID = CType(Me.Count + 1, Short)
-            Do While mcolIntroducer.Contains(CStr(iLotID))
-                iLotID = CType(iLotID + 1, Short)
-            Loop
+            iLotID = CType(NextFreeKey(mcolIntroducer), Short)
 
             With objIntroducer
                 .BranchCode = pBranchCode

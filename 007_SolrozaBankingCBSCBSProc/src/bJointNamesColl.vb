@@ -49,10 +49,7 @@ Public Class bJointNamesColl
         Try
             ' The key is Count + 1, e.g. "3" when two holders are held. After a middle item is
             ' deleted, a key still in use is skipped for the next free number.
-            Dim intMaxNo As Int16 = CType(Me.Count + 1, Int16)
-            Do While mcolJointNames.Contains(CStr(intMaxNo))
-                intMaxNo = CType(intMaxNo + 1, Int16)
-            Loop
+            Dim intMaxNo As Int16 = CType(NextFreeKey(mcolJointNames), Int16)
             Dim objJN As bJointNames
             objJN = New bJointNames
             With objJN

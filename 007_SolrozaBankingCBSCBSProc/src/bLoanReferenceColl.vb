@@ -120,10 +120,7 @@ Public Class bLoanReferenceColl : Inherits BusinessCommon : Implements IDisposab
         Try
             ' The key is the position at the time of adding. After a middle entry is deleted,
             ' Count + 1 can equal a key still in use; the next free number is taken then.
-            Index = CShort(Count + 1)
-            Do While mcolLoanReference.Contains(CStr(Index))
-                Index = CShort(Index + 1)
-            Loop
+            Index = CShort(NextFreeKey(mcolLoanReference))
             'Create a object
             objLoanReference = New bLoanReference
             'Set the properties passed into the method

@@ -52,10 +52,7 @@ Public Class bLoanRepaymentSchColl
 
         Try
             oItem = New bLoanRepaymentsSchedule
-            strKey = Count + 1
-            Do While mcolLoanRepaymentSch.Contains(CStr(strKey))
-                strKey = strKey + 1
-            Loop
+            strKey = NextFreeKey(mcolLoanRepaymentSch)
             ' The stored object is MyLoanRepaymentSch, not the one created above, so the
             ' caller must fill MyLoanRepaymentSch before calling Add.
             oItem = MyLoanRepaymentSch

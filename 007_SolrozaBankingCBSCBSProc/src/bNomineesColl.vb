@@ -74,10 +74,7 @@ Public Class bNomineesColl
         Try
             ' The key is Count + 1 when the item is added, e.g. "4" when three items exist, or the
             ' next number no item holds.
-            strNewKey = Count + 1 'get the new Key
-            Do While mcolNominees.Contains(CStr(strNewKey))
-                strNewKey = strNewKey + 1
-            Loop
+            strNewKey = NextFreeKey(mcolNominees) 'get the new Key
             pNominees = New bNominees
             With pNominees
                 .Auto_Renamed = pAuto

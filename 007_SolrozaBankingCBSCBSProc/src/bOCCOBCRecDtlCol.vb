@@ -95,10 +95,7 @@ Public Class bOCCOBCRecDtlCol
         Try
             ' Records are keyed by their position as text, e.g. "3" for the third, or by the next
             ' number no record holds.
-            nextItemNum = Count() + 1
-            Do While mcolOCCOBCRec.Contains(CStr(nextItemNum))
-                nextItemNum = nextItemNum + 1
-            Loop
+            nextItemNum = NextFreeKey(mcolOCCOBCRec)
 
             With objOCCOBCRec
                 .OCCReceivetransactionCode = pOCCReceivetransactionCode

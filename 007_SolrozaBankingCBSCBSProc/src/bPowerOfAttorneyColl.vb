@@ -52,10 +52,7 @@ Partial Public Class bPowerOfAttorneyColl
             objNewMember = New bPowerOfAttorney
 
             'set the properties passed into the method
-            intCount = Count + 1
-            Do While mcolPowerOfAttorney.Contains(CStr(intCount))
-                intCount = intCount + 1
-            Loop
+            intCount = NextFreeKey(mcolPowerOfAttorney)
             With objNewMember
                 .AutoID = pAuto
                 .BranchCode = pBranchCode

@@ -111,10 +111,7 @@ Public Class bRemarksColl
         Dim intCount As Short, objRemark As Object
 
         Try
-            intCount = Count + 1
-            Do While mcolRemarks.Contains(CStr(intCount))
-                intCount = intCount + 1
-            Loop
+            intCount = NextFreeKey(mcolRemarks)
             objRemark = New bRemarks
 
             With objRemark

@@ -336,10 +336,7 @@ Public Class bSecurityDataColl
 
             objSecData = New bSecurityData
             ' The key is the position at insertion time, or the next number no item holds.
-            lIndex = Count + 1
-            Do While mcolSecDataColl.Contains(CStr(lIndex))
-                lIndex = lIndex + 1
-            Loop
+            lIndex = NextFreeKey(mcolSecDataColl)
 
             With objSecData
                 .Acno = SecDataObj.Acno

@@ -207,10 +207,7 @@ Public Class bSecurityDetailsColl
                 IsNewCustSecDtl = CType(IsNewCustSecLine, Boolean)
             End If
             'Its used for a key
-            strKey = (Count + 1)
-            Do While mcolSecurityDt.Contains(CStr(strKey))
-                strKey = strKey + 1
-            Loop
+            strKey = NextFreeKey(mcolSecurityDt)
             objSecurityDetails = MyObjSecDtl
             mcolSecurityDt.Add(objSecurityDetails, CStr(strKey), , )
             ' The item is already in the collection when this write runs, so a failing write

@@ -325,10 +325,7 @@ Public Class bSecurityMastDetColl
         Try
             ObjSecMastDet = New bSecurityMastDet
             ' Keys are the text of Count + 1, or of the next number no item holds.
-            Index = Count + 1
-            Do While mcolSecDataColl.Contains(CStr(Index))
-                Index = Index + 1
-            Loop
+            Index = NextFreeKey(mcolSecDataColl)
             'Add in collection
             With ObjSecMastDet
                 .SecurityId = SecDataObj.SecurityId

@@ -200,10 +200,7 @@ Public Class bSignatoriesColl
 
         Try
             'Checking index
-            Index = Count + 1
-            Do While mcolSignatories.Contains(CStr(Index))
-                Index = Index + 1
-            Loop
+            Index = NextFreeKey(mcolSignatories)
 
             'Creating a new object
             objSignatories = New bSignatories

@@ -73,10 +73,7 @@ Partial Public Class bSignaturesColl
                 Dim lNextORder As Short
 
 
-                lNextORder = .Count + 1
-                Do While mcolSignatures.Contains(CStr(lNextORder))
-                    lNextORder = lNextORder + 1
-                Loop
+                lNextORder = NextFreeKey(mcolSignatures)
 
 
                 objSignature = New bSignatures

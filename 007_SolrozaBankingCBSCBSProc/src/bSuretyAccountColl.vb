@@ -61,10 +61,7 @@ Public Class bSuretyAccountColl
         Const conRoutine As String = "Add"
 
         Try
-            lngNewIndex = Count() + 1
-            Do While mcolSuretyAccount.Contains(CStr(lngNewIndex))
-                lngNewIndex = lngNewIndex + 1
-            Loop
+            lngNewIndex = NextFreeKey(mcolSuretyAccount)
 
             objResources = New bSuretyAccount
             With objResources

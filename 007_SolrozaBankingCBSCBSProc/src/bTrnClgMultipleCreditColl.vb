@@ -75,10 +75,7 @@ Public Class bTrnClgMultipleCreditColl
             Dim intIndex As Short
             Dim objTrnClgMultipleCr As bTrnClgMultipleCredit
 
-            intIndex = Count() + 1
-            Do While mcolTrnMultipleCr.Contains(CStr(intIndex))
-                intIndex = intIndex + 1
-            Loop
+            intIndex = NextFreeKey(mcolTrnMultipleCr)
             objTrnClgMultipleCr = MyObjTrnClgMultipleCr
             mcolTrnMultipleCr.Add(objTrnClgMultipleCr, intIndex)
             Add = True

@@ -60,10 +60,7 @@ Public Class bTrnFwdClgMultipleCrColl
             Dim tmpNew As bTrnFwdClgMultipleCredit
 
             ' The key is Count + 1, or the next number no entry holds.
-            PRINDEX = Count + 1
-            Do While mcolTrnMultipleCr.Contains(CStr(PRINDEX))
-                PRINDEX = PRINDEX + 1
-            Loop
+            PRINDEX = NextFreeKey(mcolTrnMultipleCr)
             tmpNew = MyObjTrnClgMultipleCr
             mcolTrnMultipleCr.Add(tmpNew, PRINDEX)
             Add = True

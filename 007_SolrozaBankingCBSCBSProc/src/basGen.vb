@@ -463,4 +463,14 @@ Public Module basGen
     Public Function InsertThruSP(ByRef pDailyTrn As bDailyTransactions) As Boolean
         Return pDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
     End Function
+    ''' <summary>
+    ''' The first collection key from Count + 1 up that is not in use, so Collection.Add gets a
+    ''' unique key after a middle item was removed.
+    ''' </summary>
+    Public Function NextFreeKey(ByVal col As Collection) As Integer
+        NextFreeKey = col.Count + 1
+        Do While col.Contains(CStr(NextFreeKey))
+            NextFreeKey = NextFreeKey + 1
+        Loop
+    End Function
 End Module
