@@ -192,14 +192,15 @@ Partial Public Class uCleringTransactions
                             End If
                         Else
                             ' An insert failure or an unknown account does not stop the loop. The
-                            ' result returned is that of the last item, and earlier failures show
-                            ' only in ErrorStr.
+                            ' function then returns False, and the failures show in ErrorStr.
                             rtnVal = False
+                            InsertMultiple_Cr_In_Daily = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0275") & "|"
                         End If
                         objTo = Nothing
                     Else
                         rtnVal = False
+                        InsertMultiple_Cr_In_Daily = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource2, "Msg0276") & "|"
                     End If
 
@@ -217,9 +218,9 @@ Partial Public Class uCleringTransactions
                                 Generate_GL_Voucher(vrTotClgTpChq, vrTotClgTpAmt, lngoutGlAcnoAuto, dbloutGlAcno, bytOutBaseType)
                             Else
                                 objGlTrn = New dDailytransactions
-                                objGlTrn.UpdateGlTrnasctions(lngoutGlAcnoAuto, Amount)
+                                objGlTrn.UpdateGlTrnasctions(lngoutGlAcnoAuto, .Item(i).Amount)
                                 objGlTrn = New dDailytransactions
-                                objGlTrn.UpdateBalance(dbloutGlAcno, TransactionNatureEnum.Credit, Amount, TransProcessEnum.Normal, bytOutBaseType, BranchCode)
+                                objGlTrn.UpdateBalance(dbloutGlAcno, TransactionNatureEnum.Credit, .Item(i).Amount, TransProcessEnum.Normal, bytOutBaseType, BranchCode)
                             End If
                         End If
 
@@ -227,7 +228,7 @@ Partial Public Class uCleringTransactions
 
                 Next
             End With
-            Return rtnVal
+            Return rtnVal AndAlso InsertMultiple_Cr_In_Daily
         Catch excp As Exception
             Throw LANVOVEXError(excp, "InsertMultiple_Cr_In_Daily", g_modName)
         Finally
@@ -274,7 +275,7 @@ Partial Public Class uCleringTransactions
             ' "5^d^101|5^d^102|" gives "101,102".
             arrRecords = Split(CStr(vrPostingTrnLst), "|")
             Post_ReleaseIndividualClearing = True
-            If UBound(arrRecords) < 0 Then
+            If UBound(arrRecords) < 1 Then
                 Post_ReleaseIndividualClearing = False
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource2, "Msg0277") & "|"
                 Exit Function
@@ -309,8 +310,9 @@ Partial Public Class uCleringTransactions
                 End If
                 If blnPosted = False Then
                     ' iTrnAuto is the last record's number, even though the whole list was posted.
-                    ' The function still returns True; failures are reported only through the
+                    ' The function returns False and the failure is also reported through the
                     ' event.
+                    Post_ReleaseIndividualClearing = False
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0278"), iTrnAuto)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
@@ -318,6 +320,7 @@ Partial Public Class uCleringTransactions
                 ' Release always passes no clearing type.
                 Dim ts As Boolean = ReleaseClearing(iBranch, vTrnDate, Nothing, vPostStr)
                 If ts = False Then
+                    Post_ReleaseIndividualClearing = False
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0279"), iTrnAuto)
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
