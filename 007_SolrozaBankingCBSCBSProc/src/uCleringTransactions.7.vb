@@ -23,6 +23,7 @@ Partial Public Class uCleringTransactions
         Dim objTrnUtility As New bTrnUtility
         Dim CrAcNo As Double
         Dim lValueAuto As Integer
+        Dim lValueDate As Object
         Dim iClgMultiRec As Short
         Dim drRow As DataRow
         Dim lxAuto As String = ""
@@ -82,6 +83,7 @@ Partial Public Class uCleringTransactions
 
                         CrAcNo = CDbl(AcNo)
                         lValueAuto = ValueAuto
+                        lValueDate = ValueDate
                         lxAuto = CStr(lxAuto & Auto_Renamed & ",")
                         If CreditMultiIndicator = 0 Then
                             ' Single-credit rows add the row's ValueAuto here. Multi-credit
@@ -101,6 +103,7 @@ Partial Public Class uCleringTransactions
                             For iClgMultiRec = 1 To iClgMultiRecCount
                                 If CreditMultiIndicator = 1 Then
                                     lValueAuto = CInt(ObjTrnClgMultipleCrColl.Item(iClgMultiRec).ValueAuto)
+                                    lValueDate = ObjTrnClgMultipleCrColl.Item(iClgMultiRec).ValueDate
                                     CrAcNo = ObjTrnClgMultipleCrColl.Item(iClgMultiRec).CreditAcno
                                     lxdate = CStr(lxdate & lValueAuto & ",")
                                 End If
@@ -161,7 +164,7 @@ Partial Public Class uCleringTransactions
                                                                     ' The schedule is marked with the amount net of
                                                                     ' penal recovery, and only when the whole amount
                                                                     ' covers at least one instalment.
-                                                                    BolRet = .MarkPaidDateInRepaySchd(AcNo, Amount - LoanRecPenal, .InstalmentAmount, ValueDate, 0, False)
+                                                                    BolRet = .MarkPaidDateInRepaySchd(CrAcNo, Amount - LoanRecPenal, .InstalmentAmount, ValueDate, 0, False)
                                                                 End If
                                                             End If
 
@@ -181,7 +184,7 @@ Partial Public Class uCleringTransactions
                                 'GOVERNMENT
                                 If VoucherType = EnumClass.VoucherTypesEnum.Government Then
                                     ObjTrnGovernment = New bTrnGovernment
-                                    If ObjTrnGovernment.GetRecord(ValueAuto, ValueDate, BranchCode) Then
+                                    If ObjTrnGovernment.GetRecord(lValueAuto, lValueDate, BranchCode) Then
                                         ObjTrnGovernment.Valid = 1
                                         ObjTrnGovernment.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                     End If
@@ -189,7 +192,7 @@ Partial Public Class uCleringTransactions
                                 'UTILITY
                                 If VoucherType = EnumClass.VoucherTypesEnum.UtilityPayment Then
                                     objTrnUtility = New bTrnUtility
-                                    If objTrnUtility.GetRecord(ValueAuto, ValueDate, BranchCode) Then
+                                    If objTrnUtility.GetRecord(lValueAuto, lValueDate, BranchCode) Then
                                         objTrnUtility.Valid = 1
                                         objTrnUtility.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                                     End If
@@ -265,9 +268,10 @@ Partial Public Class uCleringTransactions
                     lxdate = Left(lxdate, Len(lxdate) - 1)
 
                     ' Order matters: balances first, then credit dates, then the Status
-                    ' changes are saved. BolRet is overwritten by each call, so only the last
-                    ' result reaches the caller.
+                    ' changes are saved. A failed balance update stops the release; after it,
+                    ' BolRet is overwritten by each call, so only the last result reaches the caller.
                     BolRet = objTrans.UpdateBalance(BranchID, vrClgDate, lxAuto)
+                    If Not BolRet Then GoTo Label
                     BolRet = objTrans.UpdateCreditDateInClearing(BranchID, vValueDate, lxdate, WDate)
 
                     BolRet = objTrans.InsertUpdateRecord(rsMain)
