@@ -220,9 +220,9 @@ Partial Public Class uCleringTransactions
 
                         End If
 
-                        ' Any error while resetting a booking status is swallowed, so the cheque
-                        ' is still processed as returned. These calls expect rsMain to hold a row
-                        ' with an FDBookingAuto column.
+                        ' Any error while resetting a booking status is rethrown and stops the
+                        ' batch, though the cheque row is already saved as returned. These calls
+                        ' expect rsMain to hold a row with an FDBookingAuto column.
                         Try
                             'That code was needed for RBI
                             If VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
@@ -236,7 +236,7 @@ Partial Public Class uCleringTransactions
                                 Call New CBSData.dLoanSubsidyTrn().UpdateBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
                             End If
                         Catch Ex As Exception
-
+                            Throw
                         End Try
 
                         UpdateTrnClgDetails()
@@ -460,8 +460,8 @@ LABBEL:
                         .CurrencyRate = CurrencyRate
 
                         'Postage
-                        .PostagePattern = PostageReturnPattern
-                        .PostageSubPattern = PostageReturnSubPattern
+                        .PostagePattern = strPostageReturnPattern
+                        .PostageSubPattern = strPostageReturnSubPattern
                         .ReturnPostage = vrPostageChargesReceivable
                         .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert)
                     End With
