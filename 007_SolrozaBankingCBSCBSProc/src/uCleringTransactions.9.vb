@@ -536,7 +536,7 @@ Partial Public Class uCleringTransactions
     ''' </summary>
     Function PassTrnGlobally(ByVal OptionForAutho As EnumClass.TransactionPassRejectEnum, ByVal vTransList As Object) As Boolean
 
-        Dim reBool As Boolean
+        Dim reBool As Boolean, allOk As Boolean = True
         Dim i As Integer, UserID As Integer, AuthorizationNode As Integer, TransAuto As Integer, TrnBranchCode As Integer
         Dim tmpArr As Object, arrTrans As Object, vrTrfDate As Object
 
@@ -569,9 +569,9 @@ Partial Public Class uCleringTransactions
                 End If
 
                 ' A failure is reported, and processing moves on to the next item. The function
-                ' returns True once the loop finishes, unless an exception is thrown.
+                ' returns False once the loop finishes if any item failed.
                 If reBool = False Then
-                    PassTrnGlobally = False
+                    allOk = False
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0297"), TrnBranchCode) & "|"
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
@@ -587,7 +587,7 @@ Partial Public Class uCleringTransactions
                 End If
             Next i
 
-            PassTrnGlobally = True
+            PassTrnGlobally = allOk
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassTrnGlobally", g_modName)
         End Try
