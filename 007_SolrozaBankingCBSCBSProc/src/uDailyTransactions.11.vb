@@ -251,6 +251,7 @@ Partial Public Class uDailyTransactions
 
         Catch ex As Exception
             Result = False
+            ErrorStr = ErrorStr & ex.Message & "|"
         End Try
         Return Result
     End Function
@@ -400,7 +401,7 @@ Partial Public Class uDailyTransactions
 
                     If UpdateMode = DataUpdateEnum.Update Then
 
-                        If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
+                        If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Or TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
                             If TrnProcessType = TransProcessEnum.Supervisor Then
                                 .RespondSupervisor = mSupervisor
                                 .IsAuthoInRefBranch = 1
@@ -467,6 +468,7 @@ Partial Public Class uDailyTransactions
             End With
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
