@@ -365,7 +365,7 @@ Partial Public Class uDailyTransactions
                         rsMain = Nothing
                         ' A renewal reloads rsMain before FillRs fills it.
                         rsMain = objTrans.GetRecord(BranchCode, TrnDate, 0, "", Nothing)
-                        rsMain.Rows.Add(rsMain)
+                        rsMain.Rows.Add(rsMain.NewRow())
                     End If
                     FillRs()
                     AddNewDeposit = objTrans.InsertUpdateRecord(rsMain)
