@@ -224,7 +224,7 @@ LANVOVEXExit:
             MyMultipleCashWithDr.MyCashInfo.MAcName = Trim(Accounts.Name)
             ' Accounts of base type 6 are refused for multiple cash withdrawal.
             If Accounts.BaseType = 6 Then
-                ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0256") & "|"
+                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0256") & "|"
                 IsValidForMultipleWithDr = False
                 GoTo LANVOVEXExit
             End If
@@ -297,6 +297,9 @@ LANVOVEXExit:
                 If MyGetCollection.Item(i).MCheqNo > 0 Then
                     ChequeDate = MyGetCollection.Item(i).MCheqDate
                     ChequeNumber = MyGetCollection.Item(i).MCheqNo
+                Else
+                    ChequeDate = System.DBNull.Value
+                    ChequeNumber = 0
                 End If
                 Particulars = MyGetCollection.Item(i).MParticulars
                 Operator_Renamed = MyGetCollection.Item(i).MOpr
@@ -403,7 +406,7 @@ LANVOVEXExit:
                             .MParticulars = Trim(CType(dtDailyTransRow("Particulars"), String))
                         End If
                         .MCheqDate = dtDailyTransRow("ChequeDate")
-                        If Not IsDBNull(dtDailyTransRow("ChequeNumber")) Or dtDailyTransRow("ChequeNumber") > 0 Then
+                        If Not IsDBNull(dtDailyTransRow("ChequeNumber")) AndAlso dtDailyTransRow("ChequeNumber") > 0 Then
                             .MCheqNo = dtDailyTransRow("ChequeNumber")
                         End If
                         .MAmount = dtDailyTransRow("Amount")
