@@ -131,9 +131,13 @@ Partial Public Class uDailyTransactions
                                                                           crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
                                                                           False, False, 0, 0, "", "", 0, False, 0, 0)
                     End If
-                    ' For MT and TT the charge code recorded for leakage is 39, whether the
-                    ' charge came from code 39 or 176.
-                    iCharge = 39
+                    ' For MT and TT the charge code recorded for leakage is 39 for commission
+                    ' and 176 for exchange.
+                    If iCmExch = 1 Then
+                        iCharge = 39
+                    Else
+                        iCharge = 176
+                    End If
 
             End Select
             ' A zero charge account stops the voucher before anything is inserted. This also
