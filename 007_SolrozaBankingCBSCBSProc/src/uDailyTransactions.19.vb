@@ -89,7 +89,7 @@ Partial Public Class uDailyTransactions
                             curloanrecamt = mvarAmount
                         End If
                         If (Accounts.AccountMaster.ClearBalance + curloanrecamt) > 0 Then
-                            ErrorStr = ErrorStr & " " & "Credit Balance Not Allowed In Loan."
+                            ErrorStr = ErrorStr & " " & "Credit Balance Not Allowed In Loan." & "|"
                             IsValidForBalanceShort = False
                             Exit Function
                         Else
@@ -514,16 +514,14 @@ Partial Public Class uDailyTransactions
                 ElseIf IsDBNull(.PeriodFrom) Then
                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0331") & "|"
                     IsValidLocker = False
-                ElseIf Not IsDBNull(.PeriodFrom) Then
-                    If Trim(.PeriodFrom) = "" Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0331") & "|"
-                        IsValidLocker = False
-                    End If
+                ElseIf Not IsDBNull(.PeriodFrom) AndAlso Trim(.PeriodFrom) = "" Then
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0331") & "|"
+                    IsValidLocker = False
                 ElseIf IsDBNull(.PeriodTo) Then
                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0332") & "|"
                     IsValidLocker = False
                 ElseIf Not IsDBNull(.PeriodTo) Then
-                    If Trim(.PeriodFrom) = "" Then
+                    If Trim(.PeriodTo) = "" Then
                         ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0332") & "|"
                         IsValidLocker = False
                     End If
