@@ -150,6 +150,7 @@ Partial Public Class uDailyTransactions
                 arrData = Split(strData, "|")
                 For counter = 0 To UBound(arrData) Step 1
                     'UPGRADE_WARNING: Couldn't resolve default property of object arrData(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
+                    If CStr(arrData(counter)) = "" Then Continue For
                     arrTempData = Split(arrData(counter), "^")
 
                     'UPGRADE_WARNING: Couldn't resolve default property of object arrTempData(0). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
@@ -198,7 +199,7 @@ Partial Public Class uDailyTransactions
                 End If
             End If
         Catch ex As Exception
-
+            RaiseEvent NotifyEventMsg(ex.Message)
         End Try
     End Function
 
