@@ -13,8 +13,7 @@ Partial Public Class uDailyTransactions
         Dim vrSysDate As Object
         Dim blnfound As Boolean
 
-        ' Exceptions are swallowed, so the caller gets whatever result was last assigned. That
-        ' is True once the original record has been found.
+        ' Exceptions are swallowed, and the caller then gets False.
         Try
             objLoan = New bTrnLoanDetails
             MySplTrnObj = New bTrnSpl
@@ -63,6 +62,7 @@ Partial Public Class uDailyTransactions
                 Else
                     MarkLoanPrincipleReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0385"))
+                    GoTo LastLine
                 End If
 
                 With MySplTrnObj
@@ -113,7 +113,7 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-
+            MarkLoanPrincipleReversal = False
         End Try
 
 LastLine:
@@ -182,6 +182,7 @@ LastLine:
             IsValidNewLoanReversalAc = blnValid
             objCust = Nothing
         Catch ex As Exception
+            IsValidNewLoanReversalAc = False
 
         End Try
     End Function
@@ -443,6 +444,7 @@ LastLine:
             End If
             objLoan = Nothing
         Catch ex As Exception
+            MarkLoanCharges = False
         End Try
 LastLine:
 
