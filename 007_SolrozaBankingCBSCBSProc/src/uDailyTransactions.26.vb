@@ -167,11 +167,11 @@ Partial Public Class uDailyTransactions
                                                 Exit Function
                                             End If
 
-                                            ' The schedules are adjusted with this object's AcNo,
-                                            ' TrnDate and Amount, not with the values of the
-                                            ' current row.
-                                            .UnMarkPaidDateInRepaySchd(AcNo, Amount, .InstalmentAmount)
-                                            objDisbSchd.ReverseUsedAmtInSchd(AcNo, TrnDate, Amount)
+                                            ' The schedules are adjusted with the Acno, TrnDate
+                                            ' and Amount of the current row.
+                                            .UnMarkPaidDateInRepaySchd(drTrnDeletion("Acno"), drTrnDeletion("Amount"), .InstalmentAmount)
+                                            objDisbSchd.ReverseUsedAmtInSchd(drTrnDeletion("Acno"), drTrnDeletion("TrnDate"), drTrnDeletion("Amount"))
+                                            objTrnLoanDetails.InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
                                         End If
                                     End With
                                 Else
@@ -325,6 +325,11 @@ Partial Public Class uDailyTransactions
                                     ' cleared to a database null.
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
                                     bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                    If Not bAcctsRecordfound Then
+                                        lRetVal = False
+                                        ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                        Exit Function
+                                    End If
                                     bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount + mSerChgAmt)
                                 End With
                             Else
@@ -332,6 +337,11 @@ Partial Public Class uDailyTransactions
                                     .Principle = .Principle - Amount
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
                                     bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                    If Not bAcctsRecordfound Then
+                                        lRetVal = False
+                                        ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                        Exit Function
+                                    End If
                                     bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount)
                                 End With
 
@@ -345,6 +355,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .Principle = .Principle + Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                                 bAcctsRecordfound = UpdateDisbursementSchedule()
                             End With
                         End If
@@ -355,6 +370,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DueCharges = .DueCharges - Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -362,6 +382,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DueInterest = .DueInterest - Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -369,6 +394,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DuePenal = .DuePenal - Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -378,6 +408,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DueInterest = .DueInterest + Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -385,6 +420,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DueCharges = .DueCharges + Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -392,6 +432,11 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .DuePenal = .DuePenal + Amount
                                 bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                                If Not bAcctsRecordfound Then
+                                    lRetVal = False
+                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+                                    Exit Function
+                                End If
                             End With
                         End If
 
@@ -493,9 +538,8 @@ Partial Public Class uDailyTransactions
 
                     End If
 
-                    ' The return value becomes the save result, which replaces the value set by
-                    ' the checks above.
-                    r_ConfRec = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
+                    ' When the checks above pass, the return value becomes the save result.
+                    If r_ConfRec Then r_ConfRec = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
                 End With
             Else
                 r_ConfRec = False
@@ -503,10 +547,9 @@ Partial Public Class uDailyTransactions
             End If
             objDeposit = Nothing
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "DeleteRDTransactions", g_modName)
         End Try
-        ' An exception is not rethrown here. The method returns r_ConfRec as it stood when the
-        ' exception occurred.
+        ' Any exception is wrapped with this method and module name and rethrown to the caller.
         Return r_ConfRec
     End Function
 
