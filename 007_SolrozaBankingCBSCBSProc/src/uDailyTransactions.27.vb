@@ -77,7 +77,8 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-
+            ErrorStr = ErrorStr & ex.Message & "|"
+            MarkForDeletion = False
         End Try
     End Function
 #End Region
@@ -377,7 +378,10 @@ Partial Public Class uDailyTransactions
 
 
         Catch ex As Exception
-
+            ErrorStr = ErrorStr & ex.Message & "|"
+            MarkDeletionTransferBatch = False
+        Finally
+            blnDelFromTrfBatch = False
         End Try
     End Function
 
@@ -476,7 +480,10 @@ Partial Public Class uDailyTransactions
             dbDelObj = Nothing
 
         Catch ex As Exception
-
+            ErrorStr = ErrorStr & ex.Message & "|"
+            DeleteTransferBatch = False
+        Finally
+            blnDelFromTrfBatch = False
         End Try
     End Function
 
