@@ -341,8 +341,7 @@ Partial Public Class uDailyTransactions
                     ' entries in other branches are loaded from their own branch.
                     rsMain = dbTrn.GetRecord(lngBranch, pTrnDate, CInt(tempRow.Item("Auto")))
                     ' Stops at the first entry that cannot be loaded. Entries already marked stay
-                    ' marked, and the result is that of the last save, or True if nothing was
-                    ' saved yet.
+                    ' marked, and the result is False if any save failed so far, otherwise True.
                     If rsMain.Rows.Count = 0 Then Exit Function
                     ' FillProperties loads the related entry into this instance, so after this
                     ' loop the object's own properties no longer describe the entry it held on
@@ -353,9 +352,8 @@ Partial Public Class uDailyTransactions
                     CorrectionNode = pDelNode
                     DeleteFlag = True
                     FillRs()
-                    ' The result reflects only the last save, so an earlier failed save is hidden
-                    ' if a later one succeeds.
-                    MarkRelatedEntriesForDeletionForRD_TD = dbTrn.InsertUpdateRecord(rsMain)
+                    ' Every entry is saved, and any failed save makes the result False.
+                    If Not dbTrn.InsertUpdateRecord(rsMain) Then MarkRelatedEntriesForDeletionForRD_TD = False
                 End If
             Next
             dbTrn = Nothing
@@ -371,7 +369,7 @@ Partial Public Class uDailyTransactions
     ''' </summary>
     Private Function DeleteTDTransactions() As Boolean
         Try
-            ' Set first, so an exception later in the method still returns True.
+            ' Set first, so a voucher that needs no change returns True.
             DeleteTDTransactions = True
             ' And binds tighter than Or, so this reads as TDClosing, or TDReceipt with mvarCrDr at
             ' or below Debit. A TDClosing voucher closes the deposit whatever the nature.
@@ -388,6 +386,7 @@ Partial Public Class uDailyTransactions
                 End With
             End If
         Catch Err As Exception
+            DeleteTDTransactions = False
         End Try
     End Function
 
