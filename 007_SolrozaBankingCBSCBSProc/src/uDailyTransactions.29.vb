@@ -152,10 +152,10 @@ Partial Public Class uDailyTransactions
                         If mvarAmount - mvarLoanRecPenal >= 0 Then
                             If Val(rsLoanDetails.Rows(0).Item("InstallmentType") & "") = InstallmentTypeEnum.Varying Then
                                 If mvarAmount - (mvarLoanRecInterest + mvarLoanRecPenal + mvarLoanRecCharges) >= 0 Then
-                                    blnReturnedValue = objLoanRepaymentSch.MarkPaidDateByTrn(mvarAcNo, mvarAmount - (mvarLoanRecInterest + mvarLoanRecPenal + mvarLoanRecCharges), InstalmentAmount, mvarTrnDate, 0, False)
+                                    objLoanRepaymentSch.MarkPaidDateByTrn(mvarAcNo, mvarAmount - (mvarLoanRecInterest + mvarLoanRecPenal + mvarLoanRecCharges), InstalmentAmount, mvarTrnDate, 0, False)
                                 End If
                             Else
-                                blnReturnedValue = objLoanRepaymentSch.MarkPaidDateByTrn(mvarAcNo, mvarAmount - mvarLoanRecPenal, InstalmentAmount, mvarTrnDate, 0, False)
+                                objLoanRepaymentSch.MarkPaidDateByTrn(mvarAcNo, mvarAmount - mvarLoanRecPenal, InstalmentAmount, mvarTrnDate, 0, False)
                             End If
                         End If
                         'Update OverDue2 every day received
@@ -169,18 +169,18 @@ Partial Public Class uDailyTransactions
                 End If
                 ' This runs for every disbursement voucher, whatever mvarCrDr is.
                 If mvarVoucherType = VoucherTypesEnum.LoanDisbursementVoucher Then
-                    blnReturnedValue = UpdateDisbursementSchedule()
+                    blnReturnedValue = UpdateDisbursementSchedule() And blnReturnedValue
                 End If
 
                 'Update paid amount in loan disbursement schedule table
                 If mvarVoucherType = VoucherTypesEnum.cLoanReceipt Then
                     objLoanDisb = New bDisbursementSchedule
                     ' Used amounts are updated for every receipt voucher, whatever mvarCrDr is.
-                    blnReturnedValue = objLoanDisb.UpdateUsedAmountInSchd(mvarAcNo, mvarTrnDate, mvarAmount)
+                    blnReturnedValue = objLoanDisb.UpdateUsedAmountInSchd(mvarAcNo, mvarTrnDate, mvarAmount) And blnReturnedValue
                 End If
                 ' Master changes persist only here, after the schedule updates. If an exception
                 ' occurs earlier, those updates may already be written while the row is not saved.
-                blnReturnedValue = objLoanDetails.InsertUpdateRecord(rsLoanDetails)
+                blnReturnedValue = objLoanDetails.InsertUpdateRecord(rsLoanDetails) And blnReturnedValue
                 UpdateLoanTrnFromAutho = blnReturnedValue
             End If
             rsLoanDetails = Nothing
