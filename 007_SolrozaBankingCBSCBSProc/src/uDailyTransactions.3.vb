@@ -102,8 +102,7 @@ Partial Public Class uDailyTransactions
 
     ''' <summary>
     ''' Loads from the monthly data and fills only the remittance details. Returns False when no
-    ''' row is found, and also when any exception occurs, since the catch leaves the default
-    ''' False.
+    ''' row is found. Errors are raised to the caller.
     ''' </summary>
     Public Function GetRecordFromMonthly(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pAuto As Integer, Optional ByRef sQuery As Object = Nothing, Optional ByVal dt As DataTable = Nothing) As Boolean
         Dim dTxs As New CBSData.dDailytransactions
@@ -119,11 +118,12 @@ Partial Public Class uDailyTransactions
             dTxs = Nothing
             Return blnResult
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecordFromMonthly", g_modName)
         End Try
     End Function
 
     ''' <summary>
-    ''' Returns False when no row is found or when any exception occurs. The return value does
+    ''' Returns False when no row is found. Errors are raised to the caller. The return value does
     ''' not depend on whether the account lookup succeeds.
     ''' </summary>
     Public Function GetRecord(ByVal BranchID As Integer, ByVal TDate As Date, ByVal AutoID As Integer, Optional ByVal dt As DataTable = Nothing) As Boolean
@@ -185,6 +185,7 @@ Partial Public Class uDailyTransactions
             dTxs = Nothing
             Return blnResult
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecord", g_modName)
         End Try
 
     End Function
@@ -237,6 +238,7 @@ Partial Public Class uDailyTransactions
             End If
             RN = Nothing
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "AssignScrollID", g_modName)
         End Try
 
     End Sub
