@@ -7,7 +7,7 @@ Partial Public Class uDailyTransactions
 
     ''' <summary>
     ''' Posts a balanced pair of vouchers for one returned item: credit to the service-branch GL,
-    ''' then debit to the clearing GL. Returns False only when one of the inserts fails.
+    ''' then debit to the clearing GL. Returns False when an insert fails or an error is raised.
     ''' </summary>
     Private Function GenerateIRGLEntries(ByVal pBranchId As Integer, _
                                          ByVal pTransAmt As Decimal, _
@@ -80,7 +80,7 @@ Partial Public Class uDailyTransactions
                 End If
             End If
         Catch ex As Exception
-
+            bolRetVal = False
         End Try
         Return bolRetVal
     End Function
@@ -88,7 +88,7 @@ Partial Public Class uDailyTransactions
 
     ''' <summary>
     ''' Posts a single uncleared-balance credit to the clearing return GL for the branch's city.
-    ''' Returns False only when the insert fails.
+    ''' Returns False when the insert fails or an error is raised.
     ''' </summary>
     Private Function GenerateGLRevertClgEntry(ByVal pBranchId As Integer, _
              ByVal pTrnAmount As Decimal, _
@@ -175,7 +175,7 @@ Partial Public Class uDailyTransactions
             End If
             glAcno = Nothing
         Catch ex As Exception
-
+            bolRetVal = False
         End Try
 
         GenerateGLRevertClgEntry = bolRetVal
@@ -198,7 +198,7 @@ Partial Public Class uDailyTransactions
                 Me.Accounts = New bAccounts
                 bolRecExists = Me.Accounts.GetRecord(pAcno, Nothing, 0, 0, True, True)
                 If Not bolRecExists Then
-                    sOutAcMsg = GetBusinessMessage(BusinessResource.TransResource, "Trn0527") & "|"
+                    sOutAcMsg = sOutAcMsg & GetBusinessMessage(BusinessResource.TransResource, "Trn0527") & "|"
                     Return False
                 End If
             End If
@@ -261,7 +261,7 @@ Partial Public Class uDailyTransactions
                 MarkPendingChgForIwdRtnChg = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
             End With
             penChg = Nothing
-            Return True
+            Return MarkPendingChgForIwdRtnChg
         Catch ex As Exception
             Return False
         End Try
