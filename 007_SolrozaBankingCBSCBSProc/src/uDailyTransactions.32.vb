@@ -94,6 +94,7 @@ Partial Public Class uDailyTransactions
                 mvarCurrencyAmount = IIf(IsDBNull(.Rows(intRowPos).Item("CurrencyAmount")), 0, .Rows(intRowPos).Item("CurrencyAmount"))
             End With
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 End Class
