@@ -12,7 +12,7 @@ Partial Public Class uDailyTransactions
     ''' <summary>
     ''' Posts a PL voucher for the prorated locker rent, then always posts a GL voucher. Both are
     ''' system-generated and pre-authorised. The return value and DisplayEventMsg reflect the last
-    ''' insert attempted.
+    ''' insert attempted, unless the PL voucher insert failed, which is then reported instead.
     ''' </summary>
     Private Function GeneratePLLockerRentVoucher() As Boolean
         GeneratePLLockerRentVoucher = False
@@ -22,6 +22,7 @@ Partial Public Class uDailyTransactions
         Dim LockerRent As Decimal
         Dim DayDiff As Integer
         Dim AllowProposClosingInLockerRent As Integer
+        Dim PLInsertFailed As Boolean
         Dim YearEndDate As Object
 
         Dim LoopCount As Integer
@@ -130,9 +131,11 @@ Partial Public Class uDailyTransactions
                         Else
                             DisplayEventMsg = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0530") & ErrorStr
                             GeneratePLLockerRentVoucher = False
+                            PLInsertFailed = True
                         End If
                     Else
                         DisplayEventMsg = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0531") & ErrorStr
+                        PLInsertFailed = True
                     End If
 
                 End If
@@ -180,12 +183,14 @@ Partial Public Class uDailyTransactions
             If Me.TrnType = 1 Then Me.ScrollID = 0
 
 
-            ' Each outcome overwrites DisplayEventMsg, so only the GL voucher's result is
-            ' reported.
+            ' Each outcome overwrites DisplayEventMsg, except that a failed PL voucher insert
+            ' stays reported when the GL voucher succeeds.
             If IsValid() Then
                 If Me.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Insert) Then
-                    DisplayEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0529"), Me.Auto_Renamed, Me.Amount)
-                    GeneratePLLockerRentVoucher = True
+                    If Not PLInsertFailed Then
+                        DisplayEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0529"), Me.Auto_Renamed, Me.Amount)
+                        GeneratePLLockerRentVoucher = True
+                    End If
                 Else
                     DisplayEventMsg = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0530") & ErrorStr
                     GeneratePLLockerRentVoucher = False
@@ -196,7 +201,8 @@ Partial Public Class uDailyTransactions
 
             LockerParam = Nothing
         Catch ex As Exception
-
+            DisplayEventMsg = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0530") & ex.Message
+            GeneratePLLockerRentVoucher = False
         End Try
     End Function
 
