@@ -253,6 +253,7 @@ Partial Public Class uDailyTransactions
                     objTransDetails.ScrollID = 0
                 End If
                 blnSuccess = objTransDetails.InsertUpdateRecord
+                blnReturn = blnSuccess
                 objFriTrans = New bFriTrans
                 ' The log is written after the insert, and it is written even when
                 ' InsertUpdateRecord returned False.
@@ -392,7 +393,7 @@ Partial Public Class uDailyTransactions
                     blnSuccess = objTransDetails.InsertUpdateRecord
                     ' The share vouchers are posted only when a current-year share exists. When
                     ' lLockerTrnCharge is 0, the full amount stays in GL.
-                    If lLockerTrnCharge > 0 Then
+                    If blnSuccess AndAlso lLockerTrnCharge > 0 Then
                         objTransDetails.Auto_Renamed = Nothing
                         objTransDetails.AdviceFlag = Nothing
                         objTransDetails.CashierAuto = Nothing
@@ -498,10 +499,10 @@ Partial Public Class uDailyTransactions
                         Else
                             objTransDetails.ServiceTaxVoucherInfo = strtaxvoucher
                         End If
-                        blnSuccess = objTransDetails.InsertUpdateRecord
-                        ' In this branch the tax voucher is posted whatever the PL insert
-                        ' returned.
-                        If lServiceCharge <> 0 And blnRefAcCommExempted Then
+                        If blnSuccess Then blnSuccess = objTransDetails.InsertUpdateRecord
+                        ' In this branch the tax voucher is posted only when the PL insert
+                        ' succeeds.
+                        If blnSuccess AndAlso lServiceCharge <> 0 And blnRefAcCommExempted Then
                             objTransDetails.Amount = Math.Round(lServiceCharge, 2)
                             objTransDetails.AcNo = lRefAcNo
                             objTransDetails.CrDr = TransactionNatureEnum.Credit
@@ -529,6 +530,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.ServiceTaxVoucherInfo = ""
                         lServiceCharge = 0
                     End If
+                    blnReturn = blnSuccess
                 ElseIf rent > lLockerProposAmt OrElse rent = lLockerProposAmt Then
                     objTransDetails.Auto_Renamed = Nothing
                     objTransDetails.AdviceFlag = Nothing
@@ -677,7 +679,7 @@ Partial Public Class uDailyTransactions
                         objTransDetails.ScrollID = 0
                     End If
                     blnSuccess = objTransDetails.InsertUpdateRecord
-                    If lLockerTrnCharge > 0 Then
+                    If blnSuccess AndAlso lLockerTrnCharge > 0 Then
                         objTransDetails.Auto_Renamed = Nothing
                         objTransDetails.AdviceFlag = Nothing
                         objTransDetails.CashierAuto = Nothing
@@ -776,8 +778,8 @@ Partial Public Class uDailyTransactions
                         Else
                             objTransDetails.ServiceTaxVoucherInfo = strtaxvoucher
                         End If
-                        blnSuccess = objTransDetails.InsertUpdateRecord
-                        If lServiceCharge <> 0 And blnRefAcCommExempted Then
+                        If blnSuccess Then blnSuccess = objTransDetails.InsertUpdateRecord
+                        If blnSuccess AndAlso lServiceCharge <> 0 And blnRefAcCommExempted Then
                             objTransDetails.Amount = Math.Round(lServiceCharge, 2)
                             objTransDetails.AcNo = lRefAcNo
                             objTransDetails.CrDr = TransactionNatureEnum.Credit
@@ -816,6 +818,7 @@ Partial Public Class uDailyTransactions
                         Catch ex As Exception
                         End Try
                     End If
+                    blnReturn = blnSuccess
                 End If
             End If
             objLockerParam = Nothing
@@ -825,9 +828,11 @@ Partial Public Class uDailyTransactions
             objLockerBranchparam = Nothing
             objTransDetails = Nothing
         Catch ex As Exception
+            DisplayEventMsg = ex.Message
+            blnReturn = False
         End Try
-        ' Exceptions above are swallowed by the outer Catch. The method then returns blnReturn as
-        ' last set, or False if it was never assigned.
+        ' Exceptions above are caught by the outer Catch, which sets the message and makes the
+        ' method return False.
         Return blnReturn
     End Function
 
