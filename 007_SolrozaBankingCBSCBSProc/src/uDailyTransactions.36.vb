@@ -417,7 +417,7 @@ Partial Public Class uDailyTransactions
                                     If mvarCrDr = TransactionNatureEnum.Credit Then
                                         PointerTrans.Particulars = pParticulars
                                         vPart1 = Split(otrnspl.Particulars, "|")
-                                        If UBound(vPart1) > 1 Then
+                                        If UBound(vPart1) >= 15 Then
                                             PointerTrans.BeneficiaryName = vPart1(0)
                                             ' Only the beneficiary name is read from the front of
                                             ' the pipe-separated particulars, and every other
