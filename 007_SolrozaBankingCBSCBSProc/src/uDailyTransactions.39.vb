@@ -11,7 +11,7 @@ Partial Public Class uDailyTransactions
     ''' <summary>
     ''' Rejects the closure entries of a transfer scroll by setting each matching deposit back
     ''' to Closed. An empty scroll sets ErrorStr and returns False. Any exception is caught and
-    ''' the function returns False without setting ErrorStr.
+    ''' the function returns False with ErrorStr set to the exception message.
     ''' </summary>
     Public Function RejectDepositTransactions(ByVal pBranchId As Integer, ByVal pScrollId As Integer, ByVal pTrnDate As Object, ByVal pRejOpr As Integer, ByVal pDelNode As Integer) As Boolean
         Dim blnResult As Boolean
@@ -50,7 +50,8 @@ Partial Public Class uDailyTransactions
             objDailyTransactions = Nothing
             ObjDepMast = Nothing
         Catch ex As Exception
-
+            ErrorStr = ex.Message
+            RejectDepositTransactions = False
 
         End Try
 
@@ -165,15 +166,12 @@ Partial Public Class uDailyTransactions
                 End If
                 DaysInMonth = DateTime.DaysInMonth(mDate.Year, mDate.Month)
                 ' Clamp a day the target month lacks: 31 in a 30-day month becomes 30; 31 in a
-                ' 28-day month becomes 27 (DaysInMonth - 1).
+                ' 28-day month becomes 28 (DaysInMonth).
                 If mD > DaysInMonth Then
                     mD = mD - 1
 
                     If mD > DaysInMonth Then
-                        mD = DaysInMonth - 1
-                        If mD > DaysInMonth Then
-                            mD = DaysInMonth - 1
-                        End If
+                        mD = DaysInMonth
                     End If
                 End If
                 mDate = New Date(mDate.Year, mDate.Month, mD)
@@ -423,7 +421,7 @@ Partial Public Class uDailyTransactions
                     .InterestRates.Amount1 = 999999999
                     .InterestRates.CreationDate = Me.TrnDate
                     .InterestRates.StartingDate = .InterestRates.CreationDate
-                    .InterestRates.EndingDate = "31-12-2025"
+                    .InterestRates.EndingDate = Date.MaxValue.Date
                     .InterestRates.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                     mVarLoanDetails = New Solroza.Banking.CBS.CBSData.dLoanDetails
