@@ -171,6 +171,7 @@ Partial Public Class uDailyTransactions
             End If
 
             ' The deposit number is kept only for the Earnings base type.
+            intBaseType = Me.gBaseType(mvarAcNo)
             If intBaseType <> BaseTypeEnum.Earnings Then mvarDepositNumber = 0
 
             FillRs()
