@@ -59,6 +59,7 @@ Partial Public Class uDailyTransactions
 
 
             objChgCalc = New bChargeCalc
+            Dim blnLienPattern As Boolean = False
 
 
             ' Bank nature 11 uses the agent's lien commission pattern only when the deposit is
@@ -67,6 +68,7 @@ Partial Public Class uDailyTransactions
             If GetBankNature() = 11 And Me.Accounts.DepositMaster.Lien = 1 And DailyAgent.CommPatternForLien <> "" And DailyAgent.CommSubPatternNoForLien <> "" Then
 
                 curCommAmt = objChgCalc.GetRunTimeChgForPatternSubPattern(DailyAgent.CollectionAccount, enumChargeReason.chargeRsn_DailyDeposit_Payment_Commission, DailyAgent.CommPatternForLien, DailyAgent.CommSubPatternNoForLien, 0, curMaturityAmount, curMaturityAmount, DailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
+                blnLienPattern = True
             Else
                 curCommAmt = objChgCalc.GetRunTimeChgForPatternSubPattern(DailyAgent.CollectionAccount, enumChargeReason.chargeRsn_DailyDeposit_Payment_Commission, DailyAgent.CommPattern, DailyAgent.CommSubPatternNo, 0, curMaturityAmount, curMaturityAmount, DailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
             End If
@@ -74,7 +76,7 @@ Partial Public Class uDailyTransactions
             objChgsbpattern = New bChargesSubPattern
 
             ' A RoundOff1 of zero or less leaves the calculated commission unrounded.
-            If objChgsbpattern.GetRecord(DailyAgent.CommPattern, DailyAgent.CommSubPatternNo, Nothing) Then
+            If objChgsbpattern.GetRecord(IIf(blnLienPattern, DailyAgent.CommPatternForLien, DailyAgent.CommPattern), IIf(blnLienPattern, DailyAgent.CommSubPatternNoForLien, DailyAgent.CommSubPatternNo), Nothing) Then
                 If objChgsbpattern.RoundOff1 > 0 Then
                     curCommAmt = AmountRoundOff(curCommAmt, objChgsbpattern.RoundOff1, False)
                 End If
@@ -128,7 +130,7 @@ Partial Public Class uDailyTransactions
                 .VoucherType = VoucherTypesEnum.JournalVoucher
                 .EntryNode = Me.mvarAuthorisationNode
                 ' Entry and authorisation are stamped together with the supervisor as operator.
-                ' The voucher is inserted already authorised through EntryAuthorisation.
+                ' The voucher is inserted already authorised through AuthoriseRecord.
                 .EntryTime = System.DateTime.Now
                 .OperatorID = Me.mvarSupervisor
                 .AuthorisationNode = Me.mvarAuthorisationNode
@@ -140,6 +142,14 @@ Partial Public Class uDailyTransactions
 
                 .ScrollID = Me.mvarScrollID
                 .TDBatchNumber = Me.mvarTDBatchNumber
+
+                If .IsValid = False Then
+                    ErrorStr = objDBAcc.ErrorStr
+                    GenerateDailyDepoPaymentCommVouchers = False
+                    Exit Function
+                Else
+                    .InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord)
+                End If
 
                 ' PL accounts carry no deposit number, so it is set to 0. The particulars keep the
                 ' deposit account and number so the entry can be traced back.
@@ -375,6 +385,7 @@ Partial Public Class uDailyTransactions
                                 ' transfer, have been inserted. A validation exit keeps the
                                 ' earlier value.
                                 mvarServicechgAmt = SercvChgAmount
+                                GenerateVoucherForLoanServiceCharge = True
                             End With
 
                         End If
