@@ -154,7 +154,7 @@ IsValidErr:
 			' The bank-wide system lock blocks only reversals.
 			If TrnProcessType = Enums.EnumClass.TransProcessEnum.Reversal Then
 				If objBankParameters.SystemLock = 1 Then
-					ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0013")
+					ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0013") & "|"
 					isValidGeneral = False
 				End If
 			End If
