@@ -229,7 +229,6 @@ Partial Public Class uDailyTransactions
                             If Not (IsValidTermDepositAccount()) Then isValid = False
                         Case 11
                             'Bank Guarntee and LC issue deposit is related to base type 1
-                            isValid = True
                         Case Else
                             Select Case VoucherType
                                 Case VoucherTypesEnum.SelfDeposit, VoucherTypesEnum.cashdeposit, VoucherTypesEnum.CashDepositPost
@@ -415,6 +414,8 @@ Partial Public Class uDailyTransactions
         Dim HostID As CBSData.dCommon.HostEnum
         Dim Balance As Decimal
         Try
+            ' The call fills OffLineBankLimit with the pending total and PendingOffLineAmount with
+            ' the bank limit; the lines below read them so.
             Ans = IsBranchOffLine(OffLineBankLimit, PendingOffLineAmount, OffLineBranchLimit, HostID)
             If Ans = True Then
                 With Accounts.AccountMaster
@@ -425,7 +426,7 @@ Partial Public Class uDailyTransactions
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0069"), VB6.Format(OffLineBranchLimit, "##########0.00")) & "|"
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0070"), VB6.Format(PendingOffLineAmount, "##########0.00")) & "|"
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0071"), VB6.Format(OffLineBankLimit, "##########0.00")) & "|"
-                ' Bank host: 13000 plus limit 1000 gives 14000. With pending 3000 and branch limit
+                ' Bank host: 13000 plus pending 1000 gives 14000. With bank limit 3000 and branch limit
                 ' 5000, 14000 exceeds 8000, so 11000 remains. If it exceeds only the branch limit,
                 ' it is capped at the branch limit.
                 If HostID = CBSData.dCommon.HostEnum.eHostBank Then
@@ -436,7 +437,7 @@ Partial Public Class uDailyTransactions
                         AvailableOffLimits = OffLineBranchLimit
                     End If
                 ElseIf HostID = CBSData.dCommon.HostEnum.eHostBranch Then
-                    ' Branch host: the branch limit is subtracted and the bank limit added, then
+                    ' Branch host: the branch limit is subtracted and the pending total added, then
                     ' the result is capped at pending plus bank limit.
                     AvailableOffLimits = Balance - OffLineBranchLimit + OffLineBankLimit
                     If PendingOffLineAmount + OffLineBankLimit < AvailableOffLimits Then
@@ -478,7 +479,7 @@ Partial Public Class uDailyTransactions
             ObjdDailyTransactions = Nothing
             BranchOffLineLimit = New bOfflineLimits
             ' A per-account offline limit row takes precedence. Without one, the account type's
-            ' limits are used and the function returns False.
+            ' limits are used.
             ans = BranchOffLineLimit.GetRecord(mvarAcNo)
             If ans Then
                 OffLineBankLimit = BranchOffLineLimit.BankLimit
@@ -495,7 +496,7 @@ Partial Public Class uDailyTransactions
             Else
                 HostID = CBSData.dCommon.HostEnum.eHostBank
             End If
-            IsBranchOffLine = ans
+            IsBranchOffLine = True
             Exit Function
 
         Catch ex As Exception
