@@ -308,6 +308,7 @@ NextSrl2:
                     ElseIf ChkForInt = 2 Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0489") & "|"
                     End If
+                    IsValidIntMatDistributionPct = False
 
                 End If
 
@@ -318,7 +319,7 @@ NextSrl2:
 
 
         Catch ex As Exception
-
+            IsValidIntMatDistributionPct = False
         End Try
     End Function
 
