@@ -67,10 +67,10 @@ Partial Public Class uDailyTransactions
                     Select Case tBaseType
                         Case BaseTypeEnum.gClientDeposits
                             ' Client-deposit debits with no cheque are checked against the maximum
-                            ' slip amount. Here the result is assigned to IsValidMain, not
-                            ' combined with it.
+                            ' slip amount. Here the result is combined with IsValidMain, like
+                            ' the other checks.
                             If mvarChequeNumber = 0 Then
-                                IsValidMain = IsValidDebitMaxSlipAmount()
+                                If IsValidDebitMaxSlipAmount() = False Then IsValidMain = False
                             End If
                         Case BaseTypeEnum.LoansAndAdvances
                             IsValidMain = False
