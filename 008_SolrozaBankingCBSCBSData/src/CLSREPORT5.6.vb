@@ -73,9 +73,9 @@ Partial Public Class clsReport5
 
                     ' Only authorised, active instructions are listed: status 0, with a null
                     ' status counted as 0. Charges are the per-account sum of voucher type 16 rows
-                    ' in dailytransactions.
+                    ' in the daily or monthly transactions table chosen above.
                     strSql = " select sp.acno,sp.chequenumber,sp.pages,sp.instructiondate,sp.stoppaydate, sp.branchcode, b.customernumber, sp.stoppaytime,sp.amount,b.name," & _
-                             " (select sum(amount) from dailytransactions dt where dt.acno=sp.acno  and   " & GetIsNullForSQL() & "(dt.status,0)=0 and voucherType=16) as charges," & _
+                             " (select sum(amount) from" & Table & "dt where dt.acno=sp.acno  and   " & GetIsNullForSQL() & "(dt.status,0)=0 and voucherType=16) as charges," & _
                              " op.alphacode as opr,spr.alphacode as sup,a.Alphacode,a.CurrencyCode" & _
                              " from stoppayment sp ,accounttype a ,accountmaster m,accounts b,users op,users spr" & _
                              " Where sp.acno = b.acno And b.AcType = a.Code and  Upper(b.currencycode) = Upper(a.currencycode)" & _
@@ -150,7 +150,7 @@ Partial Public Class clsReport5
                              " op.alphacode as operator,spr.alphacode as supervisor,sp.reversaldate,sp.reversaltime, " & _
                              " b.name , " & _
                              " sp.branchcode, b.customernumber, " & _
-                             " (select sum(amount) from dailytransactions dt where dt.acno=sp.acno  and  " & GetIsNullForSQL() & "(dt.status,0)=0  and vouchertakenfrom=14) as charges,revop.alphacode as opr,revsp.alphacode as sup,a.CurrencyCode,a.Alphacode   " & _
+                             " (select sum(amount) from" & Table & "dt where dt.acno=sp.acno  and  " & GetIsNullForSQL() & "(dt.status,0)=0  and vouchertakenfrom=14) as charges,revop.alphacode as opr,revsp.alphacode as sup,a.CurrencyCode,a.Alphacode   " & _
                              " from stoppayment sp ,accounttype a ,accounts b,accountmaster m, " & _
                              " users op,users spr, users revop, users revsp " & _
                              " Where sp.acno = m.acno And sp.acno = b.acno And a.Code = b.AcType and  Upper(b.currencycode) = Upper(a.currencycode) " & _
