@@ -231,7 +231,7 @@ Public MustInherit Class clsCommon
                     " 0.00 TotDue,0.00 TotRec,0.00 NetDuePrn,0.00 NetDueInt,0.00 NetDueChg,0.00 NetDuePenal,0.00 LoanOverDue,0.00 LimitOverDue,0 as OverDueInstall, " & _
                     " (SELECT rp.instalmentdate from loanrepaymentsschedule rp where rp.acno=m.acno and rp.serialno=ld.paidinstalment+1) as DueFrom, " & _
                     " nvl(b.clearbalance,0)+nvl(b.pendingclg,0) as Balance,'                                                  ' Remarks ,Ac.Purpose , nvl(a.intgracePeriod,0)  as intgracePeriod ,nvl(b.InterestIndDr,0) as InterestIndDr , " & _
-                    " case when nvl(b.DrInterestApplDate,'')='' then to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') else b.DrInterestApplDate end  as  DrInterestApplDate "
+                    " case when b.DrInterestApplDate is null then to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') else b.DrInterestApplDate end  as  DrInterestApplDate "
 
                 mSqlStr = mSqlStr & " from accounts m, accountmaster b, loandetails ld, accounttype a, AccountCodes ac " & _
                     " where m.acno = b.acno and m.acno =ld.acno and m.actype = a.code and m.currencycode=a.currencycode and b.acno = ac.acno and  a.basetype =5 and m.authorised =0 and nvl(m.status,0) <>9 and m.acno between " & inpSAcno & " and " & inpEAcno
@@ -258,7 +258,7 @@ Public MustInherit Class clsCommon
                     ExecuteQuery(mSqlStr, True, 180)
                 End If
             Else
-                dtOverdue = OpenDataTable(mSqlStr, processName, True)
+                dtOverdue = OpenDataTable(mSqlStr.Replace("create table " & processName & " as ", ""), processName, True)
             End If
 
             If dtOverdue.Rows.Count > 0 Then
@@ -811,10 +811,10 @@ ExitPoint:
                     mSqlStr = "update " & processName & " set Workingdate = '" & CDate(mWorkingDate).ToString(SQLDATEFORMAT(False)) & "' "
                     ExecuteQuery(mSqlStr, False, 180)
                     ' For rows with InterestIndDr = 0 that are still inside the grace window,
-                    ' DueInterest is set to the sum of nature 1 and 2 interest effective within
+                    ' DueInterest is reduced by the sum of nature 1 and 2 interest effective within
                     ' intgracePeriod days before the working date. This happens only when that sum
                     ' does not exceed the current DueInterest.
-                    mSqlStr = "update l1 set DueInterest = intamount from " & processName & " l1, " & _
+                    mSqlStr = "update l1 set DueInterest = l1.DueInterest - intamount from " & processName & " l1, " & _
                                                 "(select l.Acno,sum(IntAmount) as intamount " & _
                                                 " from " & processName & " l,(select acno,Effdate,sum(Amount) as IntAmount " & _
                                                 " from interestmaster  " & _
@@ -862,9 +862,6 @@ ExitPoint:
 
                     ' Recovered principal covers penal, then interest, then charges. Each step
                     ' sees RecPrinciple as left by the one before, so the order must stay.
-                    mSqlStr = "update " & processName & " set RecPrinciple=RecPrinciple+ RecPenal -DuePenal " & _
-                    "where installmenttype = 0 and duepenal > recpenal and recprinciple > 0 and RecPenal + RecPrinciple > DuePenal"
-                    ExecuteQuery(mSqlStr, False, 180)
                     mSqlStr = "update " & processName & " set RecPrinciple=RecPrinciple+ RecPenal -DuePenal,RecPenal =DuePenal " & _
                     "where installmenttype = 0 and duepenal > recpenal and recprinciple > 0 and RecPenal + RecPrinciple > DuePenal"
                     ExecuteQuery(mSqlStr, False, 180)
@@ -1037,47 +1034,47 @@ ExitPoint:
                     mSqlStr = "update " & processName & " set LOANOVERDUE = 0 where LOANOVERDUE < 0 or rbal +pclg > 0 or dueinst = 0"
                     ExecuteQuery(mSqlStr, False, 180)
                 Else
-                    mSqlStr = "update " & processName & " set DuePrinciple = isnull(DuePrinciple,0)," & _
-                       "DueInterest=isnull(DueInterest,0)," & _
-                       "DueCharges=isnull(DueCharges,0), " & _
-                       "DuePenal=isnull(DuePenal,0)," & _
-                       "RecPrinciple=isnull(RecPrinciple,0)," & _
-                       "RecInterest = isnull(RecInterest,0)," & _
-                       "RecCharges = isnull(RecCharges,0)," & _
-                       "RecPenal=isnull(RecPenal,0)," & _
-                       "dueinst=isnull(dueinst,0)," & _
-                       "paidinst = isnull(paidinst,0)"
+                    mSqlStr = "update " & processName & " set DuePrinciple = nvl(DuePrinciple,0)," & _
+                       "DueInterest=nvl(DueInterest,0)," & _
+                       "DueCharges=nvl(DueCharges,0), " & _
+                       "DuePenal=nvl(DuePenal,0)," & _
+                       "RecPrinciple=nvl(RecPrinciple,0)," & _
+                       "RecInterest = nvl(RecInterest,0)," & _
+                       "RecCharges = nvl(RecCharges,0)," & _
+                       "RecPenal=nvl(RecPenal,0)," & _
+                       "dueinst=nvl(dueinst,0)," & _
+                       "paidinst = nvl(paidinst,0)"
                     ExecuteQuery(mSqlStr, True, 180)
-                    mSqlStr = "alter table " & processName & " add Workingdate datetime"
+                    mSqlStr = "alter table " & processName & " add Workingdate date"
                     ExecuteQuery(mSqlStr, True, 180)
                     mSqlStr = "update " & processName & " set Workingdate = '" & CDate(mWorkingDate).ToString(SQLDATEFORMAT(False)) & "' "
                     ExecuteQuery(mSqlStr, True, 180)
 
-                    mSqlStr = "update l1 set DueInterest = intamount from " & processName & " l1, " & _
+                    mSqlStr = "merge into " & processName & " l1 using " & _
                                                 "(select l.Acno,sum(IntAmount) as intamount " & _
                                                 " from " & processName & " l,(select acno,Effdate,sum(Amount) as IntAmount " & _
                                                 " from interestmaster  " & _
                                                 " where intnature in(1,2) and acno in(select acno from " & processName & ") group by acno,effdate) a " & _
-                                                "where a.acno = l.acno and a.EffDate between  DateAdd(d, -l.IntGracePeriod, l.WorkingDate) " & _
-                                                 " and  l.WorkingDate  and  l.InterestIndDr = 0  and  l.workingdate <= dateadd(d,l.intgracePeriod,l.DrInterestApplDate)" & _
-                                                " group by l.acno having sum(intamount) <= max(l.DueInterest) )b " & _
-                                                "where l1.acno =b.acno and intamount < =l1.dueinterest " & _
-                                                " and InterestIndDr = 0  " & _
-                                                " and  workingdate <= dateadd(d,intgracePeriod,DrInterestApplDate)"
+                                                "where a.acno = l.acno and a.EffDate between  l.WorkingDate - l.IntGracePeriod " & _
+                                                 " and  l.WorkingDate  and  l.InterestIndDr = 0  and  l.workingdate <= l.DrInterestApplDate + l.intgracePeriod" & _
+                                                " group by l.acno having sum(intamount) <= max(l.DueInterest) ) b " & _
+                                                "on (l1.acno = b.acno) when matched then update set l1.DueInterest = l1.DueInterest - b.intamount where b.intamount <= l1.dueinterest " & _
+                                                " and l1.InterestIndDr = 0  " & _
+                                                " and  l1.workingdate <= l1.DrInterestApplDate + l1.intgracePeriod"
                     ExecuteQuery(mSqlStr, True, 180)
 
-                    mSqlStr = "update " & processName & " set DuePrinciple = isnull(DuePrinciple,0)," & _
-                        "DueInterest=isnull(DueInterest,0)," & _
-                        "DueCharges=isnull(DueCharges,0), " & _
-                        "DuePenal=isnull(DuePenal,0)," & _
-                        "RecPrinciple=isnull(RecPrinciple,0)," & _
-                        "RecInterest = isnull(RecInterest,0)," & _
-                        "RecCharges = isnull(RecCharges,0)," & _
-                        "RecPenal=isnull(RecPenal,0)," & _
-                        "dueinst=isnull(dueinst,0)," & _
-                        "paidinst = isnull(paidinst,0)"
+                    mSqlStr = "update " & processName & " set DuePrinciple = nvl(DuePrinciple,0)," & _
+                        "DueInterest=nvl(DueInterest,0)," & _
+                        "DueCharges=nvl(DueCharges,0), " & _
+                        "DuePenal=nvl(DuePenal,0)," & _
+                        "RecPrinciple=nvl(RecPrinciple,0)," & _
+                        "RecInterest = nvl(RecInterest,0)," & _
+                        "RecCharges = nvl(RecCharges,0)," & _
+                        "RecPenal=nvl(RecPenal,0)," & _
+                        "dueinst=nvl(dueinst,0)," & _
+                        "paidinst = nvl(paidinst,0)"
                     ExecuteQuery(mSqlStr, True, 180)
-                    mSqlStr = "alter table  " & processName & " add dueamt money"
+                    mSqlStr = "alter table  " & processName & " add dueamt number"
                     ExecuteQuery(mSqlStr, True, 180)
                     mSqlStr = "update " & processName & " set dueamt = dueprinciple where installmenttype = 1"
                     ExecuteQuery(mSqlStr, True, 180)
@@ -1093,9 +1090,6 @@ ExitPoint:
                     ExecuteQuery(mSqlStr, True, 180)
 
 
-                    mSqlStr = "update " & processName & " set RecPrinciple=RecPrinciple+ RecPenal -DuePenal " & _
-                    "where installmenttype = 0 and duepenal > recpenal and recprinciple > 0 and RecPenal + RecPrinciple > DuePenal"
-                    ExecuteQuery(mSqlStr, True, 180)
                     mSqlStr = "update " & processName & " set RecPrinciple=RecPrinciple+ RecPenal -DuePenal,RecPenal =DuePenal " & _
                     "where installmenttype = 0 and duepenal > recpenal and recprinciple > 0 and RecPenal + RecPrinciple > DuePenal"
                     ExecuteQuery(mSqlStr, True, 180)
@@ -1177,7 +1171,7 @@ ExitPoint:
                                                          " set LOANOVERDUE = 0" & _
                                                          " where  dueinst >= NumberOfInst and Balance >= 0"
                     ExecuteQuery(mSqlStr, True, 180)
-                    mSqlStr = "alter table  " & processName & " add RecheckInd tinyint"
+                    mSqlStr = "alter table  " & processName & " add RecheckInd number(3)"
                     ExecuteQuery(mSqlStr, True, 180)
                     mSqlStr = "update " & processName & " set recheckind = 1 where dueinst >= NumberOfInst"
                     ExecuteQuery(mSqlStr, True, 180)
