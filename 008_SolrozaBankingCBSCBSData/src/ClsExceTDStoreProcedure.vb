@@ -670,7 +670,7 @@ Public Class ClsExceTDStoreProcedure
                 "		a.depositnumber as OldDepNo,b.depositnumber as NewDepNo,C.AlphaCode  as AlphaCodeOld,d.AlphaCode  as AlphaCodeNew,   " & vbCrLf & _
                 "		C.CurrencyCode  as CurrencyCodeOld,d.CurrencyCode  as CurrencyCodeNew   " & vbCrLf & _
                 "		from depositmaster a, depositmaster b,Accounttype c,Accounttype d, accounts e, users f, users g,trnfixedDeposit x    " & vbCrLf & _
-                "		where a.acno = x.acno and b.acno = x.convtoacno and c.Code = e.Actype and d.Code=e.Actype   " & vbCrLf & _
+                "		where a.acno = x.acno and b.acno = x.convtoacno and c.Code = e.Actype and d.Code=b.scheme   " & vbCrLf & _
                 "		and e.operator =f.code and e.supervisor =g.code and e.acno   = x.acno     " & vbCrLf & _
                 "		And a.DepositNumber = b.depositnumber  and a.scheme =c.code and nvl(b.status,0)<>9    " & vbCrLf & _
                 "		and e.CurrencyCode = c.CurrencyCode and e.CurrencyCode = d.CurrencyCode     " & vbCrLf & _
@@ -720,7 +720,7 @@ Public Class ClsExceTDStoreProcedure
                       "		a.depositnumber as OldDepNo,b.depositnumber as NewDepNo,C.AlphaCode  as AlphaCodeOld,d.AlphaCode  as AlphaCodeNew,  " & vbCrLf & _
                       "		C.CurrencyCode  as CurrencyCodeOld,d.CurrencyCode  as CurrencyCodeNew  " & vbCrLf & _
                       "		from depositmaster a, depositmaster b,Accounttype c,Accounttype d, accounts e, users f, users g,trnfixedDeposit x   " & vbCrLf & _
-                      "		where a.acno = x.acno and b.acno = x.convtoacno and c.Code = e.Actype and d.Code=e.Actype  " & vbCrLf & _
+                      "		where a.acno = x.acno and b.acno = x.convtoacno and c.Code = e.Actype and d.Code=b.scheme  " & vbCrLf & _
                       "		and e.operator =f.code and e.supervisor =g.code and e.acno   = x.acno    " & vbCrLf & _
                       "		And a.DepositNumber = b.depositnumber  and a.scheme =c.code and IsNull(b.status,0)<>9   " & vbCrLf & _
                       "		and e.CurrencyCode = c.CurrencyCode and e.CurrencyCode = d.CurrencyCode    " & vbCrLf & _
@@ -2233,7 +2233,7 @@ Public Class ClsExceTDStoreProcedure
                       "		    end" & vbCrLf & _
                       "		else" & vbCrLf & _
                       "		    begin" & vbCrLf & _
-                      "		        set @strSql=@strSql + 'and CustodyRevokeDate is not Null and custodyrevokedate =''' + convert(varchar(10),@WORKINGDATE,101) + ''' and a.iscustodyrevokeauthorised=1'" & vbCrLf & _
+                      "		        set @strSql=@strSql + ' and CustodyRevokeDate is not Null and custodyrevokedate =''' + convert(varchar(10),@WORKINGDATE,101) + ''' and a.iscustodyrevokeauthorised=1'" & vbCrLf & _
                       "		    end" & vbCrLf & _
                       "		set @strSql=@strSql + ' Order By a.branchcode,A.Acno ' " & vbCrLf & _
                       "		Execute SP_ExecuteSQL @strSql " & vbCrLf & _
