@@ -275,7 +275,7 @@ Partial Public Class ClsReport1
                         If mGroup = 1 Then
                             .ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = False
                         Else
-                            .ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = False
+                            .ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = True
                         End If
                         ' RepOption passes the register number to the shared layout so it can tell
                         ' registers 1-4 and 6-8 apart.
