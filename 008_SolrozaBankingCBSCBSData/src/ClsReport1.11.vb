@@ -23,9 +23,9 @@ Partial Public Class ClsReport1
         Dim tblData As New DataTable
         Try
 
-            ' Register codes 1 to 9 pass this check. Zero or anything above nine returns Nothing
+            ' Register codes 1 to 8 pass this check. Zero or anything above eight returns Nothing
             ' without running a query.
-            If mICCRegister = 0 Or mICCRegister > 9 Then
+            If mICCRegister = 0 Or mICCRegister > 8 Then
                 GetICCRegister = Nothing
                 Exit Function
             End If
