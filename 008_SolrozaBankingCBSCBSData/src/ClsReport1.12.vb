@@ -75,9 +75,6 @@ Partial Public Class ClsReport1
             If mEndOCCType < mStartOCCType Then
                 Return Nothing
             End If
-            If mStartYear = 0 Then
-                Return Nothing
-            End If
             If mEndYear = 0 Then
                 Return Nothing
             End If
@@ -523,6 +520,9 @@ Partial Public Class ClsReport1
             Catch ex As Exception
             End Try
 
+            If mProgId <> 12301 AndAlso mProgId <> 12312 Then
+                Return Nothing
+            End If
             blndata = True
             GetOCCRegister = objCR.m_Report
             Exit Function
