@@ -52,7 +52,7 @@ Partial Public Class ClsReport1
 
                 Case 2
                     ' This fragment ends on a.despatchdate with no condition of its own. The
-                    ' Between clause added below for registers 2, 3 and 7 completes it.
+                    ' Between clause added below for registers 2, 3, 7 and 8 completes it.
                     strStatus = " and a.despatchdate is not null and a.isdespatched= 1 and a.despatchdate "
                     strreporttitle = "OBC Register Despatched " & strreporttitle
 
@@ -98,10 +98,10 @@ Partial Public Class ClsReport1
 
             End Select
 
-            ' Registers 2, 3 and 7 end their status fragment on a bare date column. This appends
+            ' Registers 2, 3, 7 and 8 end their status fragment on a bare date column. This appends
             ' the mStartDesDt..mEndDesDt range to that column.
             Select Case mObcRegister
-                Case 2, 3, 7
+                Case 2, 3, 7, 8
                     strStatus = strStatus & " Between '" & GetDateStringForSQL(mStartDesDt, False) & "' And '" & GetDateStringForSQL(mEndDesDt, False) & "' "
             End Select
             ' Val of an empty or non-numeric bank string gives 0. mBankBranch 4 adds no filter,
