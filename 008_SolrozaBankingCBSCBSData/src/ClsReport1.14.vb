@@ -147,10 +147,11 @@ Partial Public Class ClsReport1
             ' report.
             If dt.Rows.Count <= 0 Then
                 blndata = False
+                objReport.m_Report.Close()
+                objReport.m_Report.Dispose()
                 Return Nothing
             End If
-            ' Any failure inside this block is ignored, and the report is still returned with
-            ' blndata True.
+            ' Any failure inside this block closes the report and is passed on to the caller.
             Try
                 With objReport.m_Report
                     .Database.Tables(0).SetDataSource(dt)
@@ -169,6 +170,9 @@ Partial Public Class ClsReport1
                     .DataDefinition.FormulaFields(4).Text = CStr(CInt(mOccObc))
                 End With
             Catch ex As Exception
+                objReport.m_Report.Close()
+                objReport.m_Report.Dispose()
+                Throw
             End Try
             blndata = True
             Return objReport.m_Report
