@@ -94,7 +94,7 @@ Partial Public Class ClsReport1
             ' The filter applies when either bound is non-zero. Both bounds go into the SQL
             ' BETWEEN as given.
             If mStartLmtAmt <> 0 Or mEndLmtAmt <> 0 Then
-                strLimitDate = strLimitDate & " and l.amount between " & mStartLmtAmt & " and " & mEndLmtAmt & " "
+                strLimitDate = strLimitDate & " and l.amount between " & mStartLmtAmt.ToString(CultureInfo.InvariantCulture) & " and " & mEndLmtAmt.ToString(CultureInfo.InvariantCulture) & " "
                 strLimitDetails = strLimitDetails & " Limit " & mStartLmtAmt.ToString("#########0.00") & " To " & mEndLmtAmt.ToString("#########0.00") & " "
             End If
 
@@ -110,7 +110,7 @@ Partial Public Class ClsReport1
             End If
 
             If mStartStkAmt <> 0 Or mEndStkAmt <> 0 Then
-                strLimitDate = strLimitDate & " and l.stockvalue between " & mStartStkAmt & " and " & mEndStkAmt & " "
+                strLimitDate = strLimitDate & " and l.stockvalue between " & mStartStkAmt.ToString(CultureInfo.InvariantCulture) & " and " & mEndStkAmt.ToString(CultureInfo.InvariantCulture) & " "
                 strLimitDetails = strLimitDetails & " Stock from " & mStartStkAmt.ToString("#########0.00") & "  To " & mEndStkAmt.ToString("#########0.00") & " "
             End If
             If mStartDocDt <> #12:00:00 AM# Then
@@ -122,7 +122,7 @@ Partial Public Class ClsReport1
                 strLimitDetails = strLimitDetails & " document renewal date from " & mStartDocRenDt.ToString(SQLDATEFORMAT(False)) & " To " & mEndDocRenDt.ToString(SQLDATEFORMAT(False)) & " "
             End If
             If mStartDPAmt <> 0 Or mEndDPAmt <> 0 Then
-                strLimitDate = strLimitDate & " and l.DrawingPower between " & mStartDPAmt & " and " & mEndDPAmt & " "
+                strLimitDate = strLimitDate & " and l.DrawingPower between " & mStartDPAmt.ToString(CultureInfo.InvariantCulture) & " and " & mEndDPAmt.ToString(CultureInfo.InvariantCulture) & " "
                 strLimitDetails = strLimitDetails & " DP from " & mStartDPAmt.ToString("#########0.00") & "  to " & mEndDPAmt.ToString("#########0.00") & " "
             End If
             If mStartInspDt <> #12:00:00 AM# Then
@@ -178,7 +178,7 @@ Partial Public Class ClsReport1
                         & " u1.alphacode as supervisor, l.status,a.CurrencyCode" _
                         & ", NVL((select  closingbalance" _
                         & " from balances b where b.acno=m.acno and b.trndate='" & GetDateStringForSQL(mEndLmtDt, False) & "' and b.branchcode=" & mbranchcode & ")," _
-                        & "  NVL((select openingbalance from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno and b1.branchcode = b.branchcode and trndate >'" & GetDateStringForSQL(mEndLmtDt, False) & "') and b.branchcode=" & mbranchcode & " and b.acno = m.acno),  NVL(m.openingbalance,0))) as openingbalancecase" _
+                        & "  NVL((select openingbalance from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno and b1.branchcode = b.branchcode and trndate >'" & GetDateStringForSQL(mEndLmtDt, False) & "') and b.branchcode=" & mbranchcode & " and b.acno = m.acno),  NVL(m.openingbalance,0))) as openingbalance" _
                         & ",Case  NVL(l.status,0) when 0 then 'Operative'" _
                         & " when 9 then 'Closed'" _
                         & " end limitStatus " _
@@ -277,13 +277,13 @@ Partial Public Class ClsReport1
                 ' False and Nothing is returned.
                 If ObjReportCall.GetReport(CInt(IIf(mLimitType = 2, EnumClass.ReportId.rptBusinessGuarantorLmtRpt, EnumClass.ReportId.LimitRegister)), EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
                     ' Any failure while binding the data tables or setting header text is
-                    ' discarded here. The report is still returned and blndata is still set True.
+                    ' passed on to the outer handler, and no report is returned.
                     Try
                         With ObjReportCall.m_Report
                             .Database.Tables(0).SetDataSource(tblLimitDetail)
                             ' The layout must contain a subreport named rptSubReport and the named
                             ' text objects set below. A missing name raises inside this block, and
-                            ' that exception is discarded.
+                            ' that exception is passed on.
                             .Subreports("rptSubReport").Database.Tables(0).SetDataSource(tblLimitDetail2)
 
                             CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("BankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
@@ -305,6 +305,7 @@ Partial Public Class ClsReport1
 
                         End With
                     Catch excp As Exception
+                        Throw
                     End Try
                     blndata = True
                 Else
@@ -317,7 +318,7 @@ Partial Public Class ClsReport1
                 Return Nothing
             End If
         Catch exp As Exception
-            ' Errors outside the inner block are passed to LANVOVEXError with the method and
+            ' Errors, including those passed on by the inner block, are passed to LANVOVEXError with the method and
             ' module names, and its result is thrown.
             Throw LANVOVEXError(exp, "getLimitRegister", g_modName, True)
         End Try
