@@ -156,6 +156,8 @@ Partial Public Class ClsReport1
                                 ' which returns Nothing and leaves blnData as it came in.
                                 If RptTrn.Rows.Count = 0 Then
                                     blnData = True
+                                    .Close()
+                                    .Dispose()
                                     GetTurnOver = Nothing
                                     Exit Function
                                 End If
