@@ -171,7 +171,8 @@ Partial Public Class ClsReport1
             strSQL.Append(" ,(select Count(closingbalance) from balances where acno=a.acno and trndate between '" & mStart & "' AND '" & mEnd & "' and closingbalance>=0) CrBalCnt ")
             strSQL.Append(" ,(select Count(closingbalance) from balances where acno=a.acno and trndate between '" & mStart & "' AND '" & mEnd & "' and closingbalance<0) DrBalCnt ")
             strSQL.Append(" from accounts a,balances b where b.acno between " & mStartAcNo & " and " & mEndAcNo & " and  ")
-            strSQL.Append(" b.branchcode=" & mBranchCode & " and a.acno=b.acno and trndate between '" & mStart & "' AND '" & mEnd & "' ")
+            If mBranchCode <> HOBRANCHCODE Then strSQL.Append(" b.branchcode=" & mBranchCode & " and ")
+            strSQL.Append(" a.acno=b.acno and trndate between '" & mStart & "' AND '" & mEnd & "' ")
             strSQL.Append(" group by a.acno) bal on a.acno = bal.acno ")
 
 			strSQL.Append(" where a.acno between " & mStartAcNo & " and " & mEndAcNo & " ")
@@ -221,6 +222,7 @@ Partial Public Class ClsReport1
                     Dim mStartDate1 As Date
                     Dim mEndDate1 As Date
                     Dim monthnumber As Short
+                    monthnumber = 1
 
                     mStartDate1 = mStartDate
                     Try
