@@ -155,12 +155,12 @@ Partial Public Class ClsReport1
                             End If
                         End If
                         Dim AvgBal As Decimal = 0
-                        ' The divisor does not count both ends. 01-Jan to 31-Jan divides by 30, so
-                        ' a period that starts and ends on the same day has a zero divisor. The
+                        ' The divisor does not count both ends. 01-Jan to 31-Jan divides by 30, and
+                        ' a period that starts and ends on the same day divides by 1. The
                         ' dividend is the derived closing balance.
                         rowRS.Item("avgbal") = (rowRS.Item("OpeningBal") + rowRS.Item("CrTurnOver") -
                                                  rowRS.Item("DrTurnOver")) /
-                                                 DateDiff(DateInterval.Day, mFromDate, tToDate)
+                                                 Math.Max(1L, DateDiff(DateInterval.Day, mFromDate, tToDate))
 
                         ' Maximum Credit Count
                         If Not GetAccountStatistics(rowRS2.Item("acno"), 8, mFromDate, tToDate, MaxCr, strTable, mWorkingDate, mBranchCode) Then Continue For
