@@ -115,6 +115,8 @@ Partial Public Class ClsReport1
                         SQL = SQL & " and a.branchcode =" & mBranchCode & ""
                     End If
 
+                    SQL = SQL & " order by a.closingdate,a.acno"
+
                     odt = OpenDataTable(SQL, "", True)
                     AddToLog("getAcOpReg", SQL)
 
