@@ -46,25 +46,22 @@ Partial Public Class ClsReport1
                     End If
                     Dt1 = OpenDataTable(strSql, "", True)
                     AddToLog("GetAccountStatisticsNewDr", strSql)
-                    ' Two rows come back only when the union ran, and each output is then the sum
-                    ' of the matching columns of both rows.
+                    ' Two rows come back only when the union ran; the count and total are then the
+                    ' sums of both rows, and the minimum and maximum are taken across them.
                     If Dt1.Rows.Count > 1 Then
                         mAmtVoucher = IIf(IsDBNull(Dt1.Rows(0)(0)) = True, 0, Dt1.Rows(0)(0))
                         mAmtVoucher += IIf(IsDBNull(Dt1.Rows(1)(0)) = True, 0, Dt1.Rows(1)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
                         mAmtToAmt += IIf(IsDBNull(Dt1.Rows(1)(1)) = True, 0, Dt1.Rows(1)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
-                        mAmtMin += IIf(IsDBNull(Dt1.Rows(1)(2)) = True, 0, Dt1.Rows(1)(2))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
-                        mAmtMax += IIf(IsDBNull(Dt1.Rows(1)(3)) = True, 0, Dt1.Rows(1)(3))
+                        SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
 
                     Else
                         ' An aggregate query without GROUP BY returns one row even when nothing
                         ' matches, with count 0 and the IsNull wrappers giving 0 amounts.
                         mAmtVoucher = IIf(IsDBNull(Dt1.Rows(0)(0)) = True, 0, Dt1.Rows(0)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
+                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
+                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
                     End If
                 Case 2
                     If mEndDate = mWorkingDate Then
@@ -86,15 +83,12 @@ Partial Public Class ClsReport1
                         mAmtVoucher += IIf(IsDBNull(Dt1.Rows(1)(0)) = True, 0, Dt1.Rows(1)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
                         mAmtToAmt += IIf(IsDBNull(Dt1.Rows(1)(1)) = True, 0, Dt1.Rows(1)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
-                        mAmtMin += IIf(IsDBNull(Dt1.Rows(1)(2)) = True, 0, Dt1.Rows(1)(2))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
-                        mAmtMax += IIf(IsDBNull(Dt1.Rows(1)(3)) = True, 0, Dt1.Rows(1)(3))
+                        SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
                     Else
                         mAmtVoucher = IIf(IsDBNull(Dt1.Rows(0)(0)) = True, 0, Dt1.Rows(0)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
+                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
+                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
                     End If
             End Select
 
@@ -103,6 +97,18 @@ Partial Public Class ClsReport1
             Throw LANVOVEXError(ex, "GetAccountStatisticsNew", g_modName, True)
         End Try
     End Function
+    Private Sub SetMinMaxFromRows(ByVal Dt1 As DataTable, ByRef mAmtMin As Decimal, ByRef mAmtMax As Decimal)
+        Dim vFound As Boolean = False
+        mAmtMin = 0
+        mAmtMax = 0
+        For Each objRow As DataRow In Dt1.Rows
+            If Not IsDBNull(objRow(0)) AndAlso CDec(objRow(0)) > 0 Then
+                If Not vFound OrElse CDec(objRow(2)) > mAmtMax Then mAmtMax = CDec(objRow(2))
+                If Not vFound OrElse CDec(objRow(3)) < mAmtMin Then mAmtMin = CDec(objRow(3))
+                vFound = True
+            End If
+        Next
+    End Sub
     Private Function GetAccountStatisticsBalanceNew(ByVal AccountNumber As Double, ByVal mStartDate As Date, ByRef mEndDate As Date, ByRef mAmtMin As Decimal, ByRef mAmtMax As Decimal, ByVal mWorkingDate As Date, ByVal mBranchCode As Integer, ByVal pOpenBal As Decimal, ByRef pAvgBal As Decimal, ByRef pCrBalCnt As Integer, ByRef pDrBalCnt As Integer) As Boolean
         Dim strSql As String = ""
         Dim clsDBal As dBalances
@@ -176,12 +182,12 @@ Partial Public Class ClsReport1
                 End If
                 Return True
             Else
-                ' The subquery sums every matching amount in the range regardless of crdr, so each
-                ' row carries the same total.
+                ' The subquery nets every matching amount in the range, taking debits as negative,
+                ' so each row carries the same total.
                 strSql = "SELECT a.Trndate,a.OpeningBalance,a.type,a.actype,  " & _
-                         " (select sum(amount) from Monthlytransactions where acno=a.acno and  " & GetIsNullForSQL() & "(status,0) = 0 And Authorised = 1  and TrnDate BETWEEN '" & GetDateStringForSQL(FDate, False) & "' AND '" & GetDateStringForSQL(sDate, False) & "' and Acno = " & vacno & ") amount, " & _
+                         " (select sum(case when crdr > 3 or (crdr = 3 and type = 21) then -amount else amount end) from Monthlytransactions where acno=a.acno and  " & GetIsNullForSQL() & "(status,0) = 0 And Authorised = 1  and TrnDate BETWEEN '" & GetDateStringForSQL(FDate, False) & "' AND '" & GetDateStringForSQL(sDate, False) & "' and Acno = " & vacno & ") amount, " & _
                          " crdr FROM Monthlytransactions a  " & _
-                         " WHERE a.Acno = " & vacno & " AND a.TrnDate bETWEEN '" & GetDateStringForSQL(FDate, False) & "' AND '" & GetDateStringForSQL(sDate, False) & "'  AND " & GetIsNullForSQL() & "(a.Status,0)=0 AND a.Authorised=1"
+                         " WHERE a.Acno = " & vacno & " AND a.TrnDate bETWEEN '" & GetDateStringForSQL(FDate, False) & "' AND '" & GetDateStringForSQL(sDate, False) & "'  AND " & GetIsNullForSQL() & "(a.Status,0)=0 AND a.Authorised=1" & " ORDER BY a.TrnDate"
                 Dt = OpenDataTable(strSql, "", True)
                 AddToLog("GetAvgBal", strSql)
                 ' The count is inclusive. For example, FDate on the 1st and sDate on the 30th give
@@ -201,16 +207,10 @@ Partial Public Class ClsReport1
                         Next vctr1
                         vStartDate = vEndDate + 1
                     Next
-                    ' The balance carried to the remaining days comes from the first row. Crdr
-                    ' above 3, or crdr 3 with type 21, subtracts the summed amount, and anything
-                    ' else adds it.
-                    If Dt.Rows(0).Item("CrDr") > 3 Then
-                        vOpeningBalance = IIf(IsDBNull(Dt.Rows(0).Item("OpeningBalance")) = True, 0, Dt.Rows(0).Item("OpeningBalance")) - IIf(IsDBNull(Dt.Rows(0).Item("Amount")) = True, 0, Dt.Rows(0).Item("Amount"))
-                    ElseIf Dt.Rows(0).Item("CrDr") = 3 And Dt.Rows(0).Item("Type") = 21 Then
-                        vOpeningBalance = Dt.Rows(0).Item("OpeningBalance") - Dt.Rows(0).Item("Amount")
-                    Else
-                        vOpeningBalance = IIf(IsDBNull(Dt.Rows(0).Item("OpeningBalance")) = True, 0, Dt.Rows(0).Item("OpeningBalance")) + IIf(IsDBNull(Dt.Rows(0).Item("Amount")) = True, 0, Dt.Rows(0).Item("Amount"))
-                    End If
+                    ' The balance carried to the remaining days is the first row's opening balance
+                    ' plus the net amount, in which crdr above 3, or crdr 3 with type 21, counts as
+                    ' negative.
+                    vOpeningBalance = IIf(IsDBNull(Dt.Rows(0).Item("OpeningBalance")) = True, 0, Dt.Rows(0).Item("OpeningBalance")) + IIf(IsDBNull(Dt.Rows(0).Item("Amount")) = True, 0, Dt.Rows(0).Item("Amount"))
                     ' vEndDate is the day before the last row's date. With that row on the 12th
                     ' and sDate on the 30th, 19 days (the 12th to the 30th) are added.
                     If vEndDate < DatePart(DateInterval.Day, sDate) Then
