@@ -34,13 +34,14 @@ Partial Public Class ClsReport1
         Dim s As String = ""
         Try
             gblnfinished = False
-            s = "select openingdate from accounts where acno=" & acno & ""
+            s = "select openingdate, openingbalance from accounts where acno=" & acno & ""
             dtAcDetails = OpenDataTable(s, "", True)
             ' The daily transactions query is built only when the period ends on the working date.
             If CDate(vToDate) = CDate(mWorkingDate) Then
-                sql = "select a.OpeningBalance ,m.* from  dailytransactions m ,accounts a " & _
+                sql = "select a.OpeningBalance ,m.TrnDate from  dailytransactions m ,accounts a " & _
                      " where m.acno = a.acno and m.acno = " & acno & " and m.trndate between '" & GetDateStringForSQL(CDate(FrDate), False) & "' and '" & GetDateStringForSQL(CDate(vToDate), False) & "'" & _
-                     " and " & GetIsNullForSQL() & "(m.status,0)=0 and m.authorised=1 order by m.trndate "
+                     " and " & GetIsNullForSQL() & "(m.status,0)=0 and m.authorised=1 "
+                If CDate(FrDate) = CDate(mWorkingDate) Then sql = sql & " order by m.trndate "
             End If
 
             ' The union all is added only when the period ends on the working date but starts on
@@ -49,10 +50,10 @@ Partial Public Class ClsReport1
                 sql = sql & " union all "
             End If
 
-            ' When the period starts on a day other than the working date, sql is assigned the
-            ' monthly transactions query.
+            ' When the period starts on a day other than the working date, the monthly
+            ' transactions query is appended to sql.
             If CDate(FrDate) <> CDate(mWorkingDate) Then
-                sql = dbHelper.GetSelectQuery("monthlytransactions") & " where acno = " & acno & " and trndate between '" & GetDateStringForSQL(CDate(FrDate), False) & "' and '" & GetDateStringForSQL(CDate(vToDate), False) & "'" & _
+                sql = sql & "select OpeningBalance, TrnDate from monthlytransactions where acno = " & acno & " and trndate between '" & GetDateStringForSQL(CDate(FrDate), False) & "' and '" & GetDateStringForSQL(CDate(vToDate), False) & "'" & _
                                                         " and " & GetIsNullForSQL() & "(status,0)=0 and authorised=1 order by trndate "
             End If
             AddToLog("CountDrCrDays", sql)
@@ -119,12 +120,12 @@ Partial Public Class ClsReport1
                 dblPrvLimit = IIf(IsDBNull(rstemp1.Rows(0)("OpeningBalance")), 0, rstemp1.Rows(0)("OpeningBalance"))
                 '-----------------OPENING BALANCE-------
 
-                If rstemp1.Rows(0)("OpeningBalance") < 0 Then
-                    ' The days from the first row's date up to vToDate are added to the side of
-                    ' the first row's OpeningBalance, on top of the per-transaction counts.
-                    intCurtransCr = intCurtransCr + DateDiff(DateInterval.Day, rstemp1.Rows(0)("TrnDate"), vToDate)
+                If gblnCr Then
+                    ' The days after the last counted date up to vToDate are added to the side
+                    ' reached last, on top of the per-transaction counts.
+                    intCurtransCr = intCurtransCr + DateDiff(DateInterval.Day, cdFromDate, vToDate)
                 Else
-                    intCurtransDr = intCurtransDr + DateDiff(DateInterval.Day, rstemp1.Rows(0)("TrnDate"), vToDate)
+                    intCurtransDr = intCurtransDr + DateDiff(DateInterval.Day, cdFromDate, vToDate)
                 End If
                 If status = ACStatus.gconAcStaDebitConditions Then
                     intDrCrDays = intCurtransCr
@@ -134,6 +135,7 @@ Partial Public Class ClsReport1
             Else
                 ' With no transactions, the result is either the whole month of FrDate or 0,
                 ' depending on the sign of dblPrvLimit.
+                dblPrvLimit = IIf(IsDBNull(dtAcDetails.Rows(0)("OpeningBalance")), 0, dtAcDetails.Rows(0)("OpeningBalance"))
                 If status = ACStatus.gconAcStaDebitConditions Then
                     If dblPrvLimit < 0 Then
                         intDrCrDays = dhDaysInMonth(FrDate)
