@@ -111,7 +111,7 @@ Partial Public Class ClsReport1
                                         "t.ReversalSupervisor = revsp.Code LEFT OUTER JOIN  DepositMaster  m ON t.Acno = m.Acno AND " & _
                                         "t.DepositNumber = m.DepositNumber LEFT OUTER JOIN  AccountType  at INNER JOIN  Accounts  a ON " & _
                                         "at.CurrencyCode = a.CurrencyCode AND at.Code = a.Actype ON t.Acno = a.Acno AND " & _
-                                        "t.BranchCode = a.BranchCode LEFT OUTER JOIN  Users  op ON t.Operator = op.Code LEFT OUTER JOIN  Users  " & _
+                                        "t.BranchCode = a.BranchCode " & currCriteria & " LEFT OUTER JOIN  Users  op ON t.Operator = op.Code LEFT OUTER JOIN  Users  " & _
                                         "sp ON t.Supervisor = sp.Code  where  " & str & " and a.Basetype = 6 "
             Else
                 ' currCriteria sits in the ON clause of the account join. An account in
@@ -245,7 +245,8 @@ Partial Public Class ClsReport1
                     Else
                         Return Nothing
                     End If
-
+                Case Else
+                    Return Nothing
             End Select
             ' blnData is True only when rows were found and a layout was chosen.
             blnData = True
