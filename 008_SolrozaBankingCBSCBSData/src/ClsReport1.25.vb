@@ -94,7 +94,7 @@ Partial Public Class ClsReport1
                 ' out with each database's own date arithmetic so the report reads one column
                 ' name. On SQL Server, issue 1 March and working date 11 March give 10.
                 If DBType = DataBaseTypeEnum.ORACLE Then
-                    strsql = strsql & " IBITDate - to_date('" & GetDateStringForSQL(mworkingdate, False) & "','dd-Mon-yyyy') DueSince "
+                    strsql = strsql & " to_date('" & GetDateStringForSQL(mworkingdate, False) & "','dd-Mon-yyyy') - IBITDate DueSince "
                 Else
                     strsql = strsql & " DateDiff(day,IBITDate,'" & GetDateStringForSQL(mworkingdate, False) & "') DueSince "
                 End If
