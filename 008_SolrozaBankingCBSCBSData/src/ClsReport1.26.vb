@@ -101,9 +101,9 @@ Partial Public Class ClsReport1
                     ' is not the working date. When both are built they are joined with union all.
                     ' Example: a range from the 1st to today builds both; a range of today alone
                     ' builds only the first; a range wholly in the past builds only the second.
-                    ' Both SELECTs read the same tablename and the same date range.
+                    ' The first SELECT reads Dailytransactions and the second reads tablename, over the same date range.
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, branchmaster c, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, branchmaster c, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.rembranchcode = c.Code and a.branchcode = f.branchcode And a.TrnDate = f.TrnDate and " & _
@@ -158,7 +158,7 @@ Partial Public Class ClsReport1
                     " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                     " f.printStatus,f.favouring,A.Particulars,0 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.remconstituentbankcode = c.BankCode and f.RemConstituentBranchCode=cb.CBrCode and a.branchcode = f.branchcode And a.TrnDate = f.TrnDate and " & _
@@ -210,7 +210,7 @@ Partial Public Class ClsReport1
                         " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                         " f.printStatus,f.favouring,A.Particulars,0 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, branchmaster c, trnremitdetails f  " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, branchmaster c, trnremitdetails f  " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.rembranchcode = c.Code and a.branchcode = f.branchcode And a.TrnDate = f.TrnDate and " & _
@@ -262,7 +262,7 @@ Partial Public Class ClsReport1
                     " f.printStatus,f.favouring,A.Particulars,0 as VchType "
 
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.remconstituentbankcode = c.BankCode and f.RemConstituentBranchCode=cb.CBrCode and a.branchcode = f.branchcode And a.TrnDate = f.TrnDate and " & _
@@ -315,7 +315,7 @@ Partial Public Class ClsReport1
                     ' Unlike the issue register, there is no ddpaid or duplicate exclusion here.
                     ' Every cancelled instrument of any kind is listed.
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, branchmaster c, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, branchmaster c, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.rembranchcode = c.Code and " & _
@@ -352,7 +352,7 @@ Partial Public Class ClsReport1
                     " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                     " f.printStatus,f.favouring,A.Particulars,1 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.remconstituentbankcode = c.BankCode and f.RemConstituentBranchCode=cb.CBrCode and " & _
@@ -393,7 +393,7 @@ Partial Public Class ClsReport1
                         " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                         " f.printStatus,f.favouring,A.Particulars,1 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, branchmaster c, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, branchmaster c, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.rembranchcode = c.Code and " & _
@@ -431,7 +431,7 @@ Partial Public Class ClsReport1
                     " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                     " f.printStatus,f.favouring,A.Particulars,1 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.remconstituentbankcode = c.BankCode and f.RemConstituentBranchCode=cb.CBrCode and " & _
@@ -471,7 +471,7 @@ Partial Public Class ClsReport1
                         " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                         " f.printStatus,f.favouring,A.Particulars,1 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, branchmaster c, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, branchmaster c, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.rembranchcode = c.Code and " & _
@@ -508,7 +508,7 @@ Partial Public Class ClsReport1
                     " a1.alphacode as Autho1,a2.alphacode as Autho2, " & _
                     " f.printStatus,f.favouring,A.Particulars,1 as VchType "
                     If mEnDate = mWorkingDate Then
-                        sqlstr = sqlstr2 & " from " & tablename & " A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
+                        sqlstr = sqlstr2 & " from Dailytransactions A, constituentbank c, constituentbranch cb, trnremitdetails f " & _
                             " LEFT OUTER JOIN users a1 ON f.authorisesign1 = a1.code " & _
                             " LEFT OUTER JOIN users a2 ON f.authorisesign2 =a2.code  " & _
                             " where f.remconstituentbankcode = c.BankCode and f.RemConstituentBranchCode=cb.CBrCode and " & _
@@ -536,6 +536,7 @@ Partial Public Class ClsReport1
                         " a.crdr<=3  " & _
                         "" & sqlstr3 & sqlstr1
                     End If
+                    strType &= " ReValidate Register "
                 End If
             End If
             ' On Oracle the unqualified select-list name is used, because an ORDER BY on a union
