@@ -155,7 +155,7 @@ Partial Public Class ClsReport1
                     ' overdueinstall is due minus paid instalments, with nulls read as 0: 10 due
                     ' and 7 paid gives 3. Paying ahead makes it negative. Only rows dated exactly
                     ' mDate are copied, with SqlCrite applied as the table is created.
-                    SqlStr = " Create Table " & tmpOD & " as select *," & GetIsNullForSQL() & "(DueInstalment,0)- " & GetIsNullForSQL() & "(PaidInstalment,0) as overdueinstall from OverDueHistory where Trndate = '" & GetDateStringForSQL(mDate, False) & "' and Acno  between " & mStAcNo & " and " & mEnAcNo & " " & SqlCrite & "    "
+                    SqlStr = " Create Table " & tmpOD & " as select OverDueHistory.*," & GetIsNullForSQL() & "(DueInstalment,0)- " & GetIsNullForSQL() & "(PaidInstalment,0) as overdueinstall from OverDueHistory where Trndate = '" & GetDateStringForSQL(mDate, False) & "' and Acno  between " & mStAcNo & " and " & mEnAcNo & " " & SqlCrite & "    "
                     ExecuteQuery(SqlStr, True, 180)
                 Else
                     tmpOD = "#tmpOverDueHistory" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
@@ -259,7 +259,7 @@ Partial Public Class ClsReport1
                    " l.overdueinstall,  l.nextinstdate as DueFrom, " & _
                    " abs(" & GetIsNullForSQL() & " ((select closingbalance from balances where " & _
                    " trndate ='" & GetDateStringForSQL(mDate, False) & "' and acno = l.acno), " & GetIsNullForSQL() & " ((select openingbalance from balances where" & _
-                   " trndate >'" & GetDateStringForSQL(mDate, False) & "' and acno = l.acno AND ROWNUM < 2 ORDER BY TRNDATE),a.openingbalance))) as balance  " & _
+                   " acno = l.acno and trndate = (select min(b2.trndate) from balances b2 where b2.acno = l.acno and b2.trndate >'" & GetDateStringForSQL(mDate, False) & "') AND ROWNUM < 2),a.openingbalance))) as balance  " & _
                     " ,'' as  remarks, " & _
                    " l.InstalmentAmount,  at.AlphaCode as alphacodel, " & _
                    " Cl.Descr ClassDescr, " & _
@@ -353,11 +353,11 @@ Partial Public Class ClsReport1
                         SqlStr = SqlStr & " and A.CurrencyCode='" & Replace(mCurrency, "'", "''") & "'"
                     End If
                 Else
-                    ' This copies balances only for accounts in tmpOD and dates up to mDate, so
+                    ' This copies balances only for accounts in tmpOD and dates from mDate on, so
                     ' the per-row balance lookups scan a smaller table.
                     tmpBalances = "#tmpBalances" & Now.ToString("ddmmyyhhmmssfftt") & TerminalId
                     Sql = ""
-                    Sql = "select * into " & tmpBalances & " from balances where acno in (select acno from " & tmpOD & ") and trndate <= '" & GetDateStringForSQL(mDate, False) & "'"
+                    Sql = "select * into " & tmpBalances & " from balances where acno in (select acno from " & tmpOD & ") and trndate >= '" & GetDateStringForSQL(mDate, False) & "'"
                     ExecuteQuery(Sql, False, 180)
 
                     ' This has the same shape as the Oracle history query. Recover here sums
@@ -375,7 +375,7 @@ Partial Public Class ClsReport1
                    " l.overdueinstall,  l.nextinstdate as DueFrom, " & _
                    " abs(" & GetIsNullForSQL() & " ((select closingbalance from " & tmpBalances & " where " & _
                    " trndate ='" & GetDateStringForSQL(mDate, False) & "' and acno = l.acno), " & GetIsNullForSQL() & " ((select top 1 openingbalance from " & tmpBalances & " where" & _
-                   " trndate >'" & GetDateStringForSQL(mDate, False) & "' and acno = l.acno),a.openingbalance))) as balance  " & _
+                   " trndate >'" & GetDateStringForSQL(mDate, False) & "' and acno = l.acno order by trndate),a.openingbalance))) as balance  " & _
                     " ,'' as  remarks, " & _
                    " l.InstalmentAmount,  at.AlphaCode as alphacodel, " & _
                    " Cl.Descr ClassDescr, " & _
