@@ -39,6 +39,7 @@ Partial Public Class ClsReport1
 
             ' A reversed range returns Nothing before any query is run.
             If Val(CStr(mStAcNo)) > Val(CStr(mEnAcNo)) Then
+                blndata = False
                 Return Nothing
             End If
 
