@@ -42,6 +42,7 @@ Partial Public Class ClsReport1
                 ' report object is still returned.
                 If dttable.Rows.Count <= 0 Then
                     blnData = False
+                    objRep.m_Report.Close()
                     getremark = Nothing
                     Exit Function
                 Else
@@ -289,7 +290,7 @@ Partial Public Class ClsReport1
                       & " and b.acno = ac.acno " _
                       & " and a.operator = u1.code and a.supervisor = u2.code" _
                       & " and at.code=ac.actype and at.CurrencyCode=ac.CurrencyCode " _
-                      & "  and ac.acno between " & Val(mstartIndicat) & " and " & Val(mEndIndicat) _
+                      & "  and ac.acno between " & Val(mstartIndicat) & " and " & Val(mEndIndicat) & StrCond _
                       & " union all select distinct at.alphacode  as alpha,b.acno as acno, a.code as custcode,category.descr as category,occupation.descr as occupation, " _
                               & " country.descr as nation,incometax.descr as it,classification.descr as class,a.code,a.branchcode,a.title,a.name,a.birthdate,a.sex, " _
                               & " a.resaddress1,a.resaddress2,a.resaddress3,a.rescity,a.respin,a.resphone1,a.resphone2, " _
