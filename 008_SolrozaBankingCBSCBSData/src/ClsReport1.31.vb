@@ -203,7 +203,7 @@ Partial Public Class ClsReport1
                             NewRow("crdr") = 1
                         ElseIf currRow("optionid") = 2 Or currRow("optionid") = 8 Or currRow("OptionId") = 10 Or currRow("OptionId") = 12 Or currRow("OptionId") = 15 Then
                             NewRow("crdr") = 4
-                        ElseIf currRow("optionid") = 4 Then
+                        ElseIf currRow("optionid") = 4 AndAlso Not IsDBNull(currRow("dcrdr")) Then
                             ' dcrdr comes from the daily transaction joined on dailyauto and
                             ' trndate. CrDr above 3 counts as paid, which is the same split the
                             ' closing-position branch uses when it rewrites OptionId.
@@ -675,7 +675,7 @@ Partial Public Class ClsReport1
                     strSqlOther.Append(" UNION " & strSqlMOF.ToString.Replace(sqlMOFInclude, sqlOtherInclude).Replace(sqlMOFAcno, sqlOtherAcno))
                     ' The whole UNION is sorted by cashier and then by Type. Each cashier's MOF,
                     ' BANK and OTHER rows come together in that text order.
-                    strSqlOther.Append(" order by b.code ,type")
+                    strSqlOther.Append(" order by cashiernumber ,type")
                     AddToLog("GetCashDenomination", strSqlOther.ToString)
                     dtTemp = OpenDataTable(strSqlOther.ToString, "", True)
 
@@ -800,21 +800,20 @@ Partial Public Class ClsReport1
                         strSQLGetData = strSQLGetData & " WHERE T.TrnDate=D.TrnDate AND T.DailyAuto=D.Auto AND T.Acno=D.Acno and d.CrDr > 3; "
                         ExecuteQuery(strSQLGetData, False, 180)
                     ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                        ' The Oracle copy is also permanent and is dropped in Finally. Unlike the
-                        ' SQL Server copy, it does not gain a crdr column here.
+                        ' The Oracle copy is also permanent and is dropped in Finally. It gains a
+                        ' crdr column that stays NULL; OptionId alone marks the linked rows here.
                         strSQLGetData = " create table " & strTmpTable & " as select * FROM CashierTransactions  where  Trndate = '" & strSqldenoDate & "'"
                         ExecuteQuery(strSQLGetData, True, 180)
+                        ExecuteQuery("alter table " & strTmpTable & " add crdr smallint", True, 180)
 
-                        ' The Oracle updates pick rows by DailyAuto alone in the outer WHERE. Any
-                        ' copied row that shares a DailyAuto with a matching row is rewritten too,
-                        ' even if its Acno differs. The SQL Server form rewrites only the matching
-                        ' row itself.
-                        strSQLGetData = " UPDATE " & strTmpTable & " SET OptionId= 1 where  dailyauto in "
-                        strSQLGetData = strSQLGetData & " (select t.dailyauto FROM " & strTmpTable & " T, Dailytransactions D "
+                        ' The Oracle updates, like the SQL Server form, rewrite only the copied
+                        ' row that itself matches on TrnDate, DailyAuto and Acno.
+                        strSQLGetData = " UPDATE " & strTmpTable & " T SET OptionId= 1 where exists "
+                        strSQLGetData = strSQLGetData & " (select 1 FROM Dailytransactions D "
                         strSQLGetData = strSQLGetData & " WHERE T.TrnDate=D.TrnDate AND T.DailyAuto=D.Auto AND T.Acno=D.Acno and d.CrDr < 4) "
                         ExecuteQuery(strSQLGetData, True, 180)
-                        strSQLGetData = " UPDATE " & strTmpTable & " SET OptionId= 2 where dailyauto in "
-                        strSQLGetData = strSQLGetData & " (select t.dailyauto FROM " & strTmpTable & " T, Dailytransactions D "
+                        strSQLGetData = " UPDATE " & strTmpTable & " T SET OptionId= 2 where exists "
+                        strSQLGetData = strSQLGetData & " (select 1 FROM Dailytransactions D "
                         strSQLGetData = strSQLGetData & " WHERE T.TrnDate=D.TrnDate AND T.DailyAuto=D.Auto AND T.Acno=D.Acno and d.CrDr > 3) "
 
                         ExecuteQuery(strSQLGetData, True, 180)
@@ -1175,7 +1174,7 @@ Partial Public Class ClsReport1
                                 "(Select Sum(D.c2000) from vaulttransactions D where D.vaultcode=b.vaultcode and   (d.optionid =1 ) and d.authorised=1    and (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)    and d.branchcode =m.branchcode    and  d.Trndate = '" & strSqldenoDate & "') as cr2000,   " & _
                                 "(Select Sum(D.c200) from vaulttransactions D   where D.vaultcode=b.vaultcode and (d.optionid =1    ) and d.authorised=1 and (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)   and  d.branchcode =m.branchcode   and d.Trndate = '" & strSqldenoDate & "') as cr200,   " & _
                                 "(Select Sum(D.c25)    from vaulttransactions D where D.vaultcode=b.vaultcode and (d.optionid =1     ) and d.authorised=1 and (" & IsNullForSQL & "(d.status,0)=0 or   " & IsNullForSQL & "(d.status,0)=5)    and d.branchcode =m.branchcode    and d.Trndate = '" & strSqldenoDate & "') as cr25,   " & _
-                                "(Select Sum(D.c10000) from vaulttransactions D where D.vaultcode=b.vaultcode and    (d.optionid =2 ) and d.authorised=1 and   (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)   and d.vaultcode =b.vaultcode    and d.Trndate = '" & strSqldenoDate & "') as dr10000,   " & _
+                                "(Select Sum(D.c10000) from vaulttransactions D where D.vaultcode=b.vaultcode and    (d.optionid =2 ) and d.authorised=1 and   (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)   and d.branchcode =m.branchcode    and d.Trndate = '" & strSqldenoDate & "') as dr10000,   " & _
                                 "(Select Sum(D.c5000) from vaulttransactions D    where D.vaultcode=b.vaultcode and (d.optionid =2    ) and d.authorised=1 and (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)    and d.branchcode =m.branchcode   and d.Trndate = '" & strSqldenoDate & "') as dr5000,    " & _
                                 "(Select Sum(D.c2000)    from vaulttransactions D where D.vaultcode=b.vaultcode and (d.optionid =2    ) and d.authorised=1 and (" & IsNullForSQL & "(d.status,0)=0 or   " & IsNullForSQL & "(d.status,0)=5)    and d.branchcode =m.branchcode    and d.Trndate = '" & strSqldenoDate & "') as dr2000,    " & _
                                 "(Select Sum(D.c200) from vaulttransactions D where D.vaultcode=b.vaultcode and   (d.optionid =2 ) and d.authorised=1   and (" & IsNullForSQL & "(d.status,0)=0 or " & IsNullForSQL & "(d.status,0)=5)   and d.branchcode =m.branchcode   and d.Trndate = '" & strSqldenoDate & "') as dr200,   " & _
