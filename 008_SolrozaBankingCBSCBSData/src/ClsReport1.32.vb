@@ -102,7 +102,7 @@ Partial Public Class ClsReport1
                         strSql = "create table " & tDtOverDue & " as " _
                             & "select at.currencycode, am.acno,a.Name,  " _
                             & "(nvl(am.depositamount,0)-nvl(am.PartWithdrawal,0))+(nvl(am.InterestAmount,0)-nvl(am.PartwithdrawalDue,0))-(nvl(am.Interestpaid,0)-nvl(am.PartwithdrawalPaid,0))-(nvl(am.CummulativeTax,0)-nvl(am.PartwithdrawalTax,0))+nvl(am.ExcessInterest,0) as NetBalance,  " _
-                            & "nvl(am.depositamount,0) as NetDeposit,  " _
+                            & "nvl(am.depositamount,0)-nvl(am.PartWithdrawal,0) as NetDeposit,  " _
                             & "(nvl(am.InterestAmount,0)-nvl(am.PartwithdrawalDue,0))-(nvl(am.Interestpaid,0)-nvl(am.PartwithdrawalPaid,0)) as NetInterest,  " _
                             & "nvl(am.InterestAmount,0) as dueinterest,nvl(am.interestpaid,0) as paidinterest,  " _
                             & "(nvl(am.CummulativeTax,0)-nvl(am.PartwithdrawalTax,0)) as NetTax,  " _
@@ -131,6 +131,9 @@ Partial Public Class ClsReport1
 
                     If mBranchCode <> 9999 Then
                         strSql = strSql & " and am.branchcode = " & mBranchCode
+                    End If
+                    If Val(lngStLedgerNo) <> 0 Then
+                        strSql = strSql & " and a.Ledger between " & lngStLedgerNo & " and " & lngEnLedgerNo
                     End If
                     If intbal = 1 Then
                         strSql = strSql & " and am.OverdueDate is not null "
@@ -246,8 +249,8 @@ Partial Public Class ClsReport1
                     ElseIf SqP.RDBMSType = 2 Then
                         strSql = "Insert into " & tDtOpenBal _
                             & " select acno,0 as depositnumber,0 as depositamount, " _
-                            & " nvl((select closingbalance from balances b where b.acno = am.acno and b.branchcode = am.branchcode and b.trndate = '" & GetDateStringForSQL(varBalDt, False) & "'), " _
-                            & "nvl(am.closingbalance,0)) as openingbalance, " _
+                            & " nvl((select closingbalance from balances b where b.acno = am.acno and b.branchcode = am.branchcode and b.trndate = (select max(b2.trndate) from balances b2 where b2.acno = b.acno and b2.branchcode = b.branchcode and b2.trndate <= '" & GetDateStringForSQL(varBalDt, False) & "')), " _
+                            & "nvl(am.openingbalance,0)) as openingbalance, " _
                             & " 0 as netinterest,0 as dueinterest,0 as paidinterest,0 as nettax, " _
                             & " '' as overduedate from branchglpl am " _
                             & " Where am.branchcode=" & mBranchCode & " and (am.acno in (select GLAccountNumber from accounttype where basetype=6) " _
@@ -418,6 +421,8 @@ Partial Public Class ClsReport1
 
                 If tDt.Rows.Count <= 0 Then
                     blndata = False
+                    rptFDBalanceBook.m_Report.Close()
+                    rptFDBalanceBook.m_Report.Dispose()
                     GetFDBalanceBook = Nothing
                     Exit Function
                 End If
