@@ -238,7 +238,7 @@ QuitHere: '
 					
 				End Try
 				
-				blnData = True
+				blnData = rsClosing.Rows.Count > 0
 				Return rsReport.m_Report
 			Else
 				Return Nothing
