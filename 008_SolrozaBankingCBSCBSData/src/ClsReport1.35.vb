@@ -62,9 +62,9 @@ Partial Public Class ClsReport1
                       & " and l.acno=i.acno and l.limitnumber = i.limitno and i.acno = a.acno" & lStrPartySecurityWhereCond
 
             If pReportType = 1 Then
-                lStrPartySecurityWhereCond = lStrPartySecurityWhereCond & " and i.authorised =1 order by at.AlphaCode,l.InspDate"
+                lstrsql = lstrsql & " and i.authorised =1 order by at.AlphaCode,l.InspDate"
             ElseIf pReportType = 2 Then
-                lStrPartySecurityWhereCond = lStrPartySecurityWhereCond & " order by at.AlphaCode,l.InspRenewalDate"
+                lstrsql = lstrsql & " order by at.AlphaCode,l.InspRenewalDate"
             End If
             ' The full SQL is logged before running, so the logged text is exactly what the
             ' database received.
