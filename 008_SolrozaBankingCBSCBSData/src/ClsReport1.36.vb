@@ -91,9 +91,9 @@ Partial Public Class ClsReport1
 					Try
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strBankHeader
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strRepHeader
-						' "hh" is a 12-hour clock with no AM/PM, so 14:05 prints as 02:05. The
-						' bills report uses "HH" and prints 14:05.
-						CType(.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date " & mWorkingDate.ToString("dd/MM/yyyy") & " Time " & TimeOfDay.ToString("hh:mm")
+						' "HH" is a 24-hour clock, so 14:05 prints as 14:05, as in the bills
+						' report.
+						CType(.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date " & mWorkingDate.ToString("dd/MM/yyyy") & " Time " & TimeOfDay.ToString("HH:mm")
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strUserText
 						
 					Catch ex As Exception
@@ -236,14 +236,15 @@ Partial Public Class ClsReport1
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
 						CType(.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "   " & TimeOfDay.ToString("HH:mm")
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & UserID & " / " & TerminalId
-						' Both titles are tested in turn, so with both flags True the "Not
-						' Received" title overwrites "Received". With both False the title is not
-						' set here.
+						' Both titles are tested in turn; with both flags True the title names
+						' neither state. With both False the title is not set here.
 						If mintreport = 1 Then
 							If mblnReceived = True Then
 								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us and Received " & strRepHeader
 							End If
 							If mblnUnReceived = False Then
+							ElseIf mblnReceived = True Then
+								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us " & strRepHeader
 							Else
 								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us But Not Received " & strRepHeader
 							End If
