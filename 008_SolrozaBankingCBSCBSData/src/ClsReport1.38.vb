@@ -209,7 +209,7 @@ Partial Public Class ClsReport1
 
                 mDtSecReg = OpenDataTable(mSQLString.ToString, "", True)
 
-                AddToLog("GetSecurityRegister", mSql)
+                AddToLog("GetSecurityRegister", mSQLString.ToString)
             Else
                 mSql = "select a.acno, e.name, s.code as securitynature, b.descr, c.clearbalance, c.accumulatedint, c.pendingclg, " & _
                 " d.AlphaCode, a.drawingpower as dp, a.sanctiondate, a.amount as limit, " & _
@@ -223,17 +223,17 @@ Partial Public Class ClsReport1
                 " d.code, a.limitnumber, x.descr as secbasetype, x.code as secbasecode, g.WorkingDate, d.CurrencyCode  " & _
                 " from limitaccount a " & _
                 " LEFT OUTER JOIN loandetails l ON a.acno=l.acno " & _
-                " ,  b LEFT OUTER JOIN securitybasetype x ON b.basecode=x.code " & _
+                " , securitynature b LEFT OUTER JOIN securitybasetype x ON b.basecode=x.code " & _
                 " ,accountmaster c, accounttype d, branchmaster g, accounts e, securitydetails s " & _
                 " Where a.acno between " & mStartAcNo & " and " & mEndAcNo & " and a.acno = s.acno and  a.limitnumber = s.limitno and s.code = b.code " & _
                 " and c.acno = e.acno and e.actype = d.code And e.CurrencyCode = d.CurrencyCode  and a.branchcode = g.code" & _
                 " and a.Acno = c.Acno and d.basetype in(3,4,5)" & _
-                " and a.acno not in (Select Acno From Accounts where Status <> " & 9 & ") "
+                " and a.acno not in (Select Acno From Accounts where Status = " & 9 & ") "
 
                 If mBranchCode <> HOBRANCHCODE Then mSql = mSql & " and a.branchcode =" & mBranchCode
                 If mCurrencyCode <> "" Then mSql = mSql & " and d.currencycode ='" & Replace(mCurrencyCode, "'", "''") & "' "
 
-                mSQLString.Append(" And e.OpeningDate <='" & GetDateStringForSQL(mDtpFor, False) & "' ")
+                mSql = mSql & " And e.OpeningDate <='" & GetDateStringForSQL(mDtpFor, False) & "' "
 
                 ' Debit keeps accounts whose clear balance plus accrued interest plus pending
                 ' clearing is below zero, and Credit those above zero. An account at exactly zero
