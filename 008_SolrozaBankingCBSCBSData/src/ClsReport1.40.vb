@@ -83,7 +83,7 @@ Partial Public Class ClsReport1
 
 
                 dtblJVTOB = New DataTable
-                Call AddToLog("GetDCBStatement", strSQL)
+                Call AddToLog("GetDCBStatement", strOBSQL)
                 dtblJVTOB = OpenDataTable(strOBSQL, "", True)
                 If dtblJVTOB.Rows.Count > 0 Then
                     For Each dr1 As DataRow In dtblJVTOB.Rows
@@ -119,6 +119,9 @@ Partial Public Class ClsReport1
                         ' an instalment of 500 gives 3 × 500 = 1500, capped at an overdue of 400.
                         dr("cdemand") = Int(DateDiff(DateInterval.Day, varStDate, varEnDate) / dr("InstFreq")) * dr("installmentamount")
                         If dr("cdemand") > dr("overdue") Then dr("cdemand") = dr("overdue")
+                    Else
+                        dr("cdemand") = dr("installmentamount")
+                        If dr("cdemand") > dr("overdue") Then dr("cdemand") = dr("overdue")
                     End If
                 Else
                     dr("cdemand") = 0
@@ -127,8 +130,8 @@ Partial Public Class ClsReport1
                 ' Arrear demand is whatever overdue remains beyond the current demand.
                 dr("ademand") = IIf(dr("overdue") > dr("cdemand"), dr("overdue") - dr("cdemand"), 0)
                 If dr("ademand") > 0 Then
-                    ' Recovery goes to arrears first, limited to the overdue amount.
-                    dr("arecover") = IIf(dr("overdue") > dr("recover"), dr("recover"), dr("overdue"))
+                    ' Recovery goes to arrears first, limited to the arrear demand.
+                    dr("arecover") = IIf(dr("ademand") > dr("recover"), dr("recover"), dr("ademand"))
                 End If
                 ' What is left after arrears counts as current recovery, up to the current demand.
                 dr("crecover") = IIf(dr("recover") > dr("arecover"), IIf(dr("recover") > dr("cdemand") + dr("arecover"), dr("cdemand"), dr("recover") - dr("arecover")), 0)
