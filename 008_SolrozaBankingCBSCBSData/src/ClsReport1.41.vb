@@ -159,7 +159,7 @@ Partial Public Class ClsReport1
 
                 ' Same columns in Oracle syntax, built as one statement without a temporary table.
                 ' The account type is read from characters 5 to 7 of acno. Both balances are the
-                ' last ones strictly before the start date and the end date, and any account with
+                ' last ones strictly before the start date and on or before the end date, and any account with
                 ' status 9 is left out. Adding a number to a date here adds that many days.
                 strSQL = "select a.branchcode,d.name as BrName, b.actype,c.alphacode as AccType,c.accountname,a.acno,b.name,   " & _
                     "z.ClosingBalance as openBalance,   " & _
@@ -175,7 +175,7 @@ Partial Public Class ClsReport1
                     " Select Acno, ClosingBalance  From Balances b where substr(Acno,5,3)  in " & _
                     " (select code from AccountType where basetype in (4,5) and Code Between " & intStAcType & " and " & intEnAcType & ") and trndate = (Select Max(TrnDate) From Balances where Acno = b.acno and trndate < '" & GetDateStringForSQL(varStDate, False) & "')  " & _
                     " )z on z.acno = a.acno left outer join (Select Acno, ClosingBalance From Balances b where substr(Acno,5,3)  in  (select code from AccountType where basetype in (4,5) and Code Between " & intStAcType & " and " & intEnAcType & ") " & _
-                    "and trndate = (Select Max(TrnDate) From Balances where Acno = b.acno and trndate < '" & GetDateStringForSQL(varEnDate, False) & "')   )y on y.acno = a.acno, accounts b,  accounttype c, branchmaster d " & _
+                    "and trndate = (Select Max(TrnDate) From Balances where Acno = b.acno and trndate <= '" & GetDateStringForSQL(varEnDate, False) & "')   )y on y.acno = a.acno, accounts b,  accounttype c, branchmaster d " & _
                     "Where a.acno = b.acno And b.AcType = c.Code And b.CurrencyCode = c.CurrencyCode And a.branchcode = d.Code And nvl(b.status, 0) <> 9 And (x.cramt > 0 Or x.dramt > 0)  " & _
             " " & strBranch & strAcType & " order by a.acno"
 
@@ -230,7 +230,7 @@ Partial Public Class ClsReport1
                 End If
 
                 ' Runs after the branch block, so in detail mode it switches section 0 of
-                ' GroupHeaderArea1 and GroupFooterArea1 back on even for a single branch. In
+                ' GroupHeaderArea1 and GroupFooterArea1 back on only for head office. In
                 ' summary mode the main report's page header, groups, detail and report footer are
                 ' hidden. The summary subreport's sections are not touched.
                 If intSummary = 1 Then
@@ -247,12 +247,12 @@ Partial Public Class ClsReport1
                 Else
                     objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).SectionFormat.EnableSuppress = False
 
-                    objRpt.m_Report.ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = False
+                    objRpt.m_Report.ReportDefinition.Areas("GroupHeaderArea1").Sections(0).SectionFormat.EnableSuppress = (mBranchCode <> HOBRANCHCODE)
                     objRpt.m_Report.ReportDefinition.Areas("GroupHeaderArea3").Sections(0).SectionFormat.EnableSuppress = False
                     objRpt.m_Report.ReportDefinition.Areas("DetailArea1").Sections(0).SectionFormat.EnableSuppress = False
 
                     objRpt.m_Report.ReportDefinition.Areas("GroupFooterArea3").Sections(0).SectionFormat.EnableSuppress = False
-                    objRpt.m_Report.ReportDefinition.Areas("GroupFooterArea1").Sections(0).SectionFormat.EnableSuppress = False
+                    objRpt.m_Report.ReportDefinition.Areas("GroupFooterArea1").Sections(0).SectionFormat.EnableSuppress = (mBranchCode <> HOBRANCHCODE)
                     objRpt.m_Report.ReportDefinition.Areas("ReportFooterArea1").Sections(0).SectionFormat.EnableSuppress = False
                 End If
 
