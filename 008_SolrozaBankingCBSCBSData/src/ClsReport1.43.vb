@@ -65,8 +65,8 @@ Partial Public Class ClsReport1
                 End If
             Else
                 mDt = New DataTable
-                ' The mortgage number is written into the SQL text. This check uses ISNULL on both
-                ' database types.
+                ' The mortgage number is written into the SQL text. This check uses the null
+                ' function of the configured database type.
                 mSQLString = " select mortgageno  from SecurityMaster where  mortgageno = " & MortGageNo & " and status = 0 and authorised = 1 "
                 ' Any security with an authorised, active transaction of trntype 3 is left out.
                 ' The same filter is repeated on every mortgage-wise security query, so the
@@ -76,7 +76,7 @@ Partial Public Class ClsReport1
                 ' usedamount totals zero; a null usedamount counts as zero. No row means either
                 ' some amount is used or no qualifying security exists, and both cases take the
                 ' account-based queries below.
-                mSQLString = mSQLString & " group by mortgageno  having sum(isnull(usedamount,0)) = 0 "
+                mSQLString = mSQLString & " group by mortgageno  having sum(" & GetIsNullForSQL() & "(usedamount,0)) = 0 "
                 mDt = OpenDataTable(mSQLString, , True)
                 If mDt.Rows.Count > 0 Then
                     SecChqNonChq = False
@@ -136,12 +136,13 @@ Partial Public Class ClsReport1
                     ' Nothing draws on this mortgage, so ClearBalance and Amount are fixed at 0.
                     ' The customer is reached through securitymaster.CustomerNo instead of through
                     ' an account.
+                    Dim mConcat As String = If(DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle, " || ", " + ")
                     mSQLString = "Select " & MortGageNo & "  as MortGageNo , 0 as ClearBalance,Adv.AdvocateName,Adv.ValuationDate,Adv.ValuerName,Adv.TitleDate,Adv.SecurityId, Adv.Acno, Adv.SecurityValue," _
-                    & "0 as Amount,  Adv.Name , " & GetIsNullForSQL() & "(Adv.Add1,'') + " _
-                    & " " & GetIsNullForSQL() & "(Adv.Add2,'') + " & GetIsNullForSQL() & "(Adv.Add3,'') as Add1, Adv.RevenueSurveyNo, Adv.FinalPlotNo, " _
+                    & "0 as Amount,  Adv.Name , " & GetIsNullForSQL() & "(Adv.Add1,'')" & mConcat _
+                    & " " & GetIsNullForSQL() & "(Adv.Add2,'')" & mConcat & GetIsNullForSQL() & "(Adv.Add3,'') as Add1, Adv.RevenueSurveyNo, Adv.FinalPlotNo, " _
                     & " Adv.NorthBoundry, Adv.EastBoundry, Adv.WestBoundry, Adv.SouthBoundry, Adv.CarpetAres, " _
-                    & " C.Name as CustomerName, " & GetIsNullForSQL() & "(C.ResAddress1,'') + " _
-                    & GetIsNullForSQL() & "(C.ResAddress2,'') + " _
+                    & " C.Name as CustomerName, " & GetIsNullForSQL() & "(C.ResAddress1,'')" & mConcat _
+                    & GetIsNullForSQL() & "(C.ResAddress2,'')" & mConcat _
                     & " " & GetIsNullForSQL() & "(C.ResAddress3,'') as ResAddress1, C.ResCity, C.ResPin, C.ResPhone1,Adv.CitySurveyNo " _
                     & ",adv.valuationamount, adv.insurableamount " _
                     & " from " _
@@ -295,7 +296,7 @@ Partial Public Class ClsReport1
                         & " nvl(Document14Id,0) , " _
                         & " nvl(Document15Id,0), nvl(Document16Id,0), nvl(Document17Id,0), " _
                         & " nvl(Document18Id,0) , nvl(Document19Id,0) , nvl(Document20Id,0) )) a " _
-                        & " ,advancesecurity  s ,SecurityMAster m where " _
+                        & " , " & IIf(SecChqNonChq, " advancesecurity ", " AdvanceSecurityMaster ") & "  s ,SecurityMAster m where " _
                         & " d.sECURITYNATURE = a.SecurityNature and d.securityid =s.securityid and m.securityid = s.securityid and m.mortgageno = " & MortGageNo & " "
                 Else
 
