@@ -210,7 +210,7 @@ Partial Public Class ClsReport1
                                " or dateofdeposit = '" & GetDateStringForSQL(mOpenDate, False) & "' then 0 " &
                                " when dm.RenewalDate = '" & GetDateStringForSQL(mOpenDate, False) & "' then 0   " &
                                " when interestindicator = 1 and isnull(dm.Prematureamount,0) <>0 then dm.prematureamount " &
-                               " when (dm.closingamount > dm.depositamount + dm.interestamount) and dm.enticipatedinterest =  0 and dm.maturitydate <> '" & mOpenDate.ToString("dd-MMM-yyyy") & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 1 and Maturitydate in(select holidaydate from calender) then dm.closingamount -dm.depositamount " &
+                               " when (dm.closingamount > dm.depositamount + dm.interestamount) and dm.enticipatedinterest =  0 and dm.maturitydate <> '" & GetDateStringForSQL(mOpenDate, False) & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 1 and Maturitydate in(select holidaydate from calender) then dm.closingamount -dm.depositamount " &
                                " when (dm.closingamount > dm.depositamount + dm.interestamount) and dm.enticipatedinterest =  0 then dm.closingamount - (dm.depositamount + dm.interestamount-dm.interestpaid) " &
                                " when interestindicator = 2 and isnull(dm.closingamount,0) > dm.depositamount then dm.closingamount - dm.depositamount " &
                                " when dm.maturitydate <> '" & GetDateStringForSQL(mOpenDate, False) & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 2 and (Maturitydate not in(select holidaydate from calender) or datediff(d,maturitydate,closingdate)>=1) then 0 " &
@@ -309,7 +309,7 @@ Partial Public Class ClsReport1
                 dtsub = OpenDataTable(mSubQry.ToString, "", True)
                 mSubQry.Length = 0
 
-                mSubQry.Append(" Select AcNo,Name,CustNo,BirthDate from JointNames where isnull(status,0)<>9 and BranchCode = " & CLng(pBrCode))
+                mSubQry.Append(" Select AcNo,Name,CustNo,BirthDate from JointNames where isnull(status,0)<>9" & If(IsNothing(pBrCode), "", " and BranchCode = " & CLng(pBrCode)))
                 dtjoint = OpenDataTable(mSubQry.ToString, "", True)
 
                 GetFDSuppleBothSide = TrnTableBothSide
@@ -533,7 +533,7 @@ Partial Public Class ClsReport1
                                    " when (dm.closingamount > dm.depositamount + dm.interestamount) and dm.enticipatedinterest =  0 and dm.maturitydate <> '" & GetDateStringForSQL(mOpenDate, False) & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 1 and Maturitydate in(select holidaydate from calender) then dm.closingamount -dm.depositamount " &
                                    " when (dm.closingamount > dm.depositamount + dm.interestamount) and dm.enticipatedinterest =  0 then dm.closingamount - (dm.depositamount + dm.interestamount-dm.interestpaid) " &
                                    " when interestindicator = 2 and NVL(dm.closingamount,0) > dm.depositamount then dm.closingamount - dm.depositamount " &
-                                   " when dm.maturitydate <> '" & GetDateStringForSQL(mOpenDate, False) & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 2 and (Maturitydate not in(select holidaydate from calender) or nvl(maturitydate-closingdate,0)>=1) then 0 " &
+                                   " when dm.maturitydate <> '" & GetDateStringForSQL(mOpenDate, False) & "' and dm.closingdate > dm.maturitydate and dm.interestindicator = 2 and (Maturitydate not in(select holidaydate from calender) or nvl(closingdate-maturitydate,0)>=1) then 0 " &
                                    " when dm.maturitydate < '" & GetDateStringForSQL(mOpenDate, False) & "' and NVL(dm.closingamount,0) > dm.depositamount then dm.closingamount - dm.depositamount " &
                                    " when dm.maturitydate = '" & GetDateStringForSQL(mOpenDate, False) & "' and NVL(dm.closingamount,0) = dm.depositamount + dm.interestamount then dm.closingamount  " &
                                    " else dm.EnticipatedInterest end   ) - dm.Excessinterest as EnticipatedInterest , " &
@@ -680,7 +680,7 @@ Partial Public Class ClsReport1
                 dtsub = OpenDataTable(mSubQry.ToString, "", True)
                 mSubQry.Length = 0
 
-                mSubQry.Append(" Select AcNo,Name,CustNo,BirthDate from JointNames where " & GetIsNullForSQL() & "(status,0)<>9 and BranchCode = " & CLng(pBrCode))
+                mSubQry.Append(" Select AcNo,Name,CustNo,BirthDate from JointNames where " & GetIsNullForSQL() & "(status,0)<>9" & If(IsNothing(pBrCode), "", " and BranchCode = " & CLng(pBrCode)))
                 dtjoint = OpenDataTable(mSubQry.ToString, "", True)
 
                 GetFDSuppleBothSide = TrnTableBothSide
