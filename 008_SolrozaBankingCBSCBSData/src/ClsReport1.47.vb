@@ -64,8 +64,8 @@ Partial Public Class ClsReport1
             ' January to March it is the as-on date itself.
             curMonth = Month(mAsOnDate)
             If curMonth > 3 Then
-                ' The literal is day first, so CDate needs a culture that reads dd/MM.
-                mDate = CDate("31/03/" & CStr(Year(mAsOnDate) + 1))
+                ' The date is built from its parts, so the thread culture does not matter.
+                mDate = DateSerial(Year(mAsOnDate) + 1, 3, 31)
             Else
                 mDate = mAsOnDate
             End If
@@ -81,28 +81,28 @@ Partial Public Class ClsReport1
                     ' gives 0. For example, a 40 month gap gives 3.
                     tmpSQL = "select " + _
                              " case " + _
-                             " when NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0)  >  60 then 6" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 37 and 60 then  3" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 25 and 36 then  2" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 13 and 24 then  1" + _
+                             " when NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0)  >  60 then 6" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 37 and 60 then  3" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 25 and 36 then  2" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 13 and 24 then  1" + _
                              " else 0 end as GroupSlab, " + _
                               " Case when TO_CHAR(TO_DATE(RenewalDate),'MM') < 4 then " + _
-                              "  case when NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1  > 5 then 6   " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 3 and 5 then 3 " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 2 and 3 then 2  " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 1 and 2 then 1  else 0 end  " + _
+                              "  case when NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1  > 5 then 6   " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 3 and 5 then 3 " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 2 and 3 then 2  " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 1 and 2 then 1  else 0 end  " + _
                                " else " + _
-                               " case when NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) > 5 then 6   " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 3 and 5 then 3  " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 2 and 3 then 2   " + _
-                               " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 1 and 2 then 1  else 0 end  " + _
+                               " case when NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) > 5 then 6   " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 3 and 5 then 3  " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 2 and 3 then 2   " + _
+                               " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 1 and 2 then 1  else 0 end  " + _
                                " end as NewGroupSlab,  " + _
                                " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),'YYYY'),0) as Diffyear," + _
                                " case when TO_CHAR(TO_DATE(RenewalDate),'MM') < 4 then  " + _
                                " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) else " + _
                                " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 " + _
                                " end as NewDiffyear, " + _
-                               " * from (select at.Code,at.AlphaCode,at.AccountName,am.InsuranceChg,am.UnrecoverCharg,am.InterestInd7 , am.PenalInterestInd7," + _
+                               " tab.* from (select at.Code,at.AlphaCode,at.AccountName,am.InsuranceChg,am.UnrecoverCharg,am.InterestInd7 , am.PenalInterestInd7," + _
                     "a.acno,c.name,c.MemberNo as MemberNo, c.resaddress1,c.resaddress2,c.resaddress3,c.rescity, " + _
                     " c.respin,c.resphone1,c.resphone2,"
 
@@ -217,15 +217,22 @@ Partial Public Class ClsReport1
                   " left outer join lien le on am.acno = le.acno and nvl(le.indicator,0) <> 9  " + _
                   " left outer join customer cs on cs.code = s.CustNo  " + _
                   " left outer join IntRateMaster i on am.acno = i.acno  And i.ratetype = 2  and '" & GetDateStringForSQL(mAsOnDateForMC, False) & "' between i.startingdate and i.endingdate "
+
+                    If blnIsForGB Then
+                        tmpSQL &= " inner join Branchmaster bm on am.branchcode = bm.code "
+                        tmpSQL &= " inner join accountcodes ac on am.acno = ac.acno "
+                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("industry", mCurrentLang) & "  ON ac.industry = industry.code "
+                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("Sector", mCurrentLang) & "  ON ac.prioritysector = sector.code "
+                    End If
                 Else
-                    ' The SQL Server form reads z at mAsOnDate, while the limit subqueries and
-                    ' rate join use mAsOnDateForMC.
+                    ' The SQL Server form reads z, the limit subqueries and the rate join at
+                    ' mAsOnDateForMC.
                     tmpSQL = tmpSQL & " from Accounts a ,customer c , " + _
                 " (select ac.acno," + GetIsNullForSQL() + "((select b.closingbalance " + _
                  " from balances b where b.acno = ac.acno and b.trndate ='" & _
-                           GetDateStringForSQL(mAsOnDate, False) & "' and b.branchcode = " & mBranchCode & "),  " + _
+                           GetDateStringForSQL(mAsOnDateForMC, False) & "' and b.branchcode = " & mBranchCode & "),  " + _
                             GetIsNullForSQL() + "((select top 1 b.openingbalance from balances b  " + _
-          "	where b.acno = ac.acno and b.trndate > '" & GetDateStringForSQL(mAsOnDate, False) & _
+          "	where b.acno = ac.acno and b.trndate > '" & GetDateStringForSQL(mAsOnDateForMC, False) & _
                  "' 	and b.branchcode = " & mBranchCode & " order by b.trndate)," + GetIsNullForSQL() + "((select Openingbalance from Accounts x where x.acno = ac.acno and x.branchcode = " & mBranchCode & "),0))) openingbalance from accounts ac ) z," +
                  "accounttype at  ,accountmaster am " + _
                   " left outer join SuretyAccount sa on sa.Acno = am.Acno and isnull(sa.status,0)<>9 left outer join SuretyMaster s on s.auto = sa.SuretyCode " + _
@@ -494,9 +501,9 @@ Partial Public Class ClsReport1
                     End If
 
                     If blnNotOverDue = True Then
-                        ' Expired limits give a negative overdue, so this keeps only rows whose
-                        ' limit has not yet expired.
-                        tmpSQL = tmpSQL + " And OverDue >= 0"
+                        ' Expired limits give a negative overdue and an excess over drawing power a
+                        ' positive one, so this keeps only rows within an unexpired limit.
+                        tmpSQL = tmpSQL + " And OverDue = 0"
                     End If
                 End If
             End If
