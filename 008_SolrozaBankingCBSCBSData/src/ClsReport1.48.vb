@@ -188,7 +188,11 @@ Partial Public Class ClsReport1
             ' fallback as above), penal interest and accumulated interest are all zero. On the
             ' working date no rows are dropped. The final read sorts by acno in its own query.
             If bytBankNature = 11 Then
-                If Not CDate(fromDate) = mWorkingDate Then
+                If Not CDate(fromDate) = mWorkingDate And DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
+                    strSelect = strSelect & " and not (nvl((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
+                            "  nvl((select Ind7Interest from temp im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
+                            " and rownum< 2 ),am.InterestInd7)) = 0 and nvl(penalinterestind7,0) = 0 and nvl(accumulatedint,0) = 0) order by a.acno "
+                ElseIf Not CDate(fromDate) = mWorkingDate Then
                     strSelect = strSelect & " and not (isnull((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
                             "   isnull((select top 1 Ind7Interest from intapplieddetails im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
                             " order by INTAPPLYDATE desc),am.InterestInd7)) = 0 and isnull(penalinterestind7,0) = 0 and isnull(accumulatedint,0) = 0) order by a.acno "
@@ -237,14 +241,14 @@ Partial Public Class ClsReport1
                     ' the opening balance of a later balances row, else the current branchglpl
                     ' closing balance. When none of these exists the column becomes NULL
                     ' rather than 0.00.
-                    strSelect = "update t set GLIntreceivableAmt  = isnull((select closingbalance from balances where acno =T.InterestReceivableGLAcno and branchcode = T.branchcode and trndate = '" & strASONDate & "'), isnull((select top 1 openingbalance from balances where acno =T.InterestReceivableGLAcno  and branchcode = T.BRANCHCODE and trndate > '" & strASONDate & "'),(select closingbalance from branchglpl where acno =T.InterestReceivableGLAcno   and branchcode = T.branchcode))) FROM " & tmpTableName & " T "
+                    strSelect = "update t set GLIntreceivableAmt  = isnull((select closingbalance from balances where acno =T.InterestReceivableGLAcno and branchcode = T.branchcode and trndate = '" & strASONDate & "'), isnull((select top 1 openingbalance from balances where acno =T.InterestReceivableGLAcno  and branchcode = T.BRANCHCODE and trndate > '" & strASONDate & "' order by trndate),(select closingbalance from branchglpl where acno =T.InterestReceivableGLAcno   and branchcode = T.branchcode))) FROM " & tmpTableName & " T "
                     ExecuteQuery(strSelect, False, 180)
 
 
                     strSelect = "update " & tmpTableName & " set  IntPayableName = a.name from " & tmpTableName & " t,accounts a where a.acno =InterestPayableAccount "
                     ExecuteQuery(strSelect, False, 180)
 
-                    strSelect = "update t set GLIntPayableAmt  = isnull((select closingbalance from balances where acno =T.InterestPayableAccount and branchcode = T.branchcode and trndate = '" & strASONDate & "'), isnull((select top 1 openingbalance from balances where acno =T.InterestPayableAccount  and branchcode = T.BRANCHCODE and trndate > '" & strASONDate & "'),(select closingbalance from branchglpl where acno =T.InterestPayableAccount   and branchcode = T.branchcode))) FROM " & tmpTableName & " T "
+                    strSelect = "update t set GLIntPayableAmt  = isnull((select closingbalance from balances where acno =T.InterestPayableAccount and branchcode = T.branchcode and trndate = '" & strASONDate & "'), isnull((select top 1 openingbalance from balances where acno =T.InterestPayableAccount  and branchcode = T.BRANCHCODE and trndate > '" & strASONDate & "' order by trndate),(select closingbalance from branchglpl where acno =T.InterestPayableAccount   and branchcode = T.branchcode))) FROM " & tmpTableName & " T "
                     ExecuteQuery(strSelect, False, 180)
                 Else
                     ExecuteQuery(strSelect, False, 180)
