@@ -81,9 +81,9 @@ Partial Public Class ClsReport1
             If objCall.GetReport(10259, EnumClass.RptFileTypeEnum.RPT) Then
                 ' Errors while filling the header text objects are swallowed, so the report is
                 ' still returned if the layout lacks one of the named objects.
+                objCall.m_Report.Database.Tables(0).SetDataSource(Rst)
                 Try
                     With objCall.m_Report
-                        .Database.Tables(0).SetDataSource(Rst)
 
                         CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
 
@@ -178,9 +178,9 @@ Partial Public Class ClsReport1
             ' When the report cannot be loaded, Nothing is returned and blnData keeps the caller's
             ' value.
             If objCall.GetReport(10289) Then
+                objCall.m_Report.Database.Tables(0).SetDataSource(rst)
                 Try
                     With objCall.m_Report
-                        .Database.Tables(0).SetDataSource(rst)
 
                         CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
 
@@ -244,12 +244,12 @@ Partial Public Class ClsReport1
                             SqlStr.Append(" select " & mDetail & " as mDetails," & GetIsNullForSQL() & "(c.ClgBranchCode,0) ClgBranch,cr.Name, ")
                             ' SORTCODE is the city code followed by the bank code and clearing
                             ' branch code, each left-padded with zeros to 3 digits. Bank 7 becomes
-                            ' 007. cast to char(10) leaves the city code blank-padded to ten
-                            ' characters.
-                            SqlStr.Append(" cast(b.citycode as char(10)) || lpad(rtrim(ltrim(cast(c.bankcode as char(10)))),3,'0') ")
+                            ' 007. The blanks that cast to char(10) adds to the city code are
+                            ' trimmed.
+                            SqlStr.Append(" rtrim(ltrim(cast(b.citycode as char(10)))) || lpad(rtrim(ltrim(cast(c.bankcode as char(10)))),3,'0') ")
                             SqlStr.Append(" || lpad(rtrim(ltrim(cast(" & GetIsNullForSQL() & "(c.clgbranchCode,0) as char(10)))),3,'0')  as SORTCODE ,   ")
                             SqlStr.Append(" c.bankcode,cb.name as Bname,c.chequeno chequenumber,c.amount,'' lotno,c.BranchCode,  ")
-                            SqlStr.Append(" cast(b.citycode as char(10)) || LPAD(rtrim(ltrim(cast(b.selfbankclg as char(10)))),3,'0') ")
+                            SqlStr.Append(" rtrim(ltrim(cast(b.citycode as char(10)))) || LPAD(rtrim(ltrim(cast(b.selfbankclg as char(10)))),3,'0') ")
                             SqlStr.Append(" || LPAD(rtrim(ltrim(cast(b.selfbranchclg as char(10)))),3,'0')  as PRESBKBR,'' TrnCode  ")
                             SqlStr.Append(" from Outwardreturn C, clearingbanks cb,branchmaster b ,accounts at,clearingbranches cr ")
                             SqlStr.Append(" where c.bankcode=cb.code and " & GetIsNullForSQL() & "(c.status,0)=0 and c.authorised=1 and b.code=c.branchcode  ")
@@ -278,10 +278,10 @@ Partial Public Class ClsReport1
                             ' with returnindicator 1. Locked rows and types 26 to 29 and above 30
                             ' are left out.
                             SqlStr.Append(" select " & mDetail & " as mDetails, c.ClgBranch,cr.Name, ")
-                            SqlStr.Append(" cast(b.citycode as char(10)) || LPAD(rtrim(ltrim(CAST(c.bankcode as char(10)))),3,'0') ")
+                            SqlStr.Append(" rtrim(ltrim(cast(b.citycode as char(10)))) || LPAD(rtrim(ltrim(CAST(c.bankcode as char(10)))),3,'0') ")
                             SqlStr.Append(" || LPAD(rtrim(ltrim(cast(c.clgbranch as char(10)))),3,'0')  as SORTCODE ,   ")
                             SqlStr.Append(" c.bankcode,cb.name as Bname,c.chequenumber,c.amount,c.lotno,c.BranchCode,  ")
-                            SqlStr.Append(" cast(b.citycode as char(10)) || LPAD(rtrim(ltrim(cast(b.selfbankclg as char(10)))),3,'0') ")
+                            SqlStr.Append(" rtrim(ltrim(cast(b.citycode as char(10)))) || LPAD(rtrim(ltrim(cast(b.selfbankclg as char(10)))),3,'0') ")
                             SqlStr.Append(" || LPAD(rtrim(ltrim(cast(b.selfbranchclg as char(10)))),3,'0')  as PRESBKBR,MT.TrnCode  ")
                             SqlStr.Append(" from clearingtransactions c,clearingbanks cb,branchmaster b ,accounttype at, MICRTransactionCode MT , clearingbranches cr  ")
                             SqlStr.Append(" where c.bankcode=cb.code ")
@@ -290,6 +290,7 @@ Partial Public Class ClsReport1
                             ' statuses 1 and 2.
                             SqlStr.Append(" and NVL(c.status,10)=0 and c.crdr=2 and c.authorised=1 and (c.type<26 or c.type=30) ")
                             SqlStr.Append(" and b.code=c.branchcode and b.citycode=cb.citycode and c.AcType=at.Code and at.BaseType=MT.BaseType ")
+                            SqlStr.Append(" and MT.TrnCode = (select min(m2.TrnCode) from MICRTransactionCode m2 where m2.BaseType=MT.BaseType) ")
                             SqlStr.Append(" and c.locktrn=0  and c.branchcode between " & mFrBrcode & " and " & mToBrcode & " And ((c.trndate='" & GetDateStringForSQL(mTrnDate) & "' and c.clgtype=6) ) ")
                             SqlStr.Append(" and cb.clghouse1= '1'  And c.ClgType in (6) and (c.returnindicator=1 ) and cr.BankCode = c.BankCode and c.ClgBranch = cr.Code  ")
                         Else
@@ -300,8 +301,8 @@ Partial Public Class ClsReport1
                             SqlStr.Append(" c.bankcode,cb.name as Bname,c.chequenumber,c.amount,c.lotno,c.BranchCode,  ")
                             SqlStr.Append(" convert(char(3),b.citycode ) + Right('0000000' + rtrim(ltrim(convert(char(3),b.selfbankclg))),3) ")
                             SqlStr.Append(" + Right('0000000' + rtrim(ltrim(convert(char(3),b.selfbranchclg))),3)  as PRESBKBR, ")
-                            ' The Oracle branch joins MICRTransactionCode, so each matching code
-                            ' yields its own row. This subquery takes a single code per base type,
+                            ' The Oracle branch joins MICRTransactionCode on the lowest code per
+                            ' base type. This subquery takes a single code per base type,
                             ' and without an order by, which one it takes is not fixed.
                             SqlStr.Append(" (select top 1 MT.TrnCode  from MICRTransactionCode MT where basetype=at.basetype) TrnCode ")
                             ' The outer joins keep cheques whose clearing branch or account has no
