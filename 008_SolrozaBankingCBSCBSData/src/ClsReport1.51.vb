@@ -48,12 +48,16 @@ Partial Public Class ClsReport1
                 Else
                     sqlstr = "select cast(code as varchar) + ',' from branchmaster where code between " _
                             & mFrBrcode & " and " & mToBrcode & " order by code  for xml path ('')"
-                    sqlstr = ExecuteScalar(sqlstr, True)
+                    sqlstr = Convert.ToString(ExecuteScalar(sqlstr, True))
                 End If
 
                 ' The branch list always ends in a comma, which Left drops before the split. For
                 ' example, "101,102,105," gives the codes 101, 102 and 105. If no branch lies in
-                ' the range the string is empty, Left is given a length of -1, and it throws.
+                ' the range the string is empty, and the caller gets Nothing with blnData False.
+                If sqlstr.Length = 0 Then
+                    blnData = False
+                    Return Nothing
+                End If
                 mBrcodeStr = VB.Split(VB.Left(sqlstr, sqlstr.Length - 1), ",")
                 For mBrcode = 0 To mBrcodeStr.Length - 1
                     ' Each pass builds one select per branch. Every sub-select is an aggregate
@@ -74,9 +78,9 @@ Partial Public Class ClsReport1
                     strSql.Append("(select " & GetIsNullForSQL() & "(sum(Amount),0) DistributedLoans from " & mTableName & " where type=31 and branchcode=" & mBrcodeStr(mBrcode) & "  and status =0 and authorised=1) DistributedLoans,")
                     strSql.Append("(select " & GetIsNullForSQL() & "(sum(Amount),0) InterestofLoans from " & mTableName & " where type=21 and branchcode=" & mBrcodeStr(mBrcode) & " and status =0 and authorised=1) InterestofLoans,")
                     strSql.Append("(select " & GetIsNullForSQL() & "(sum(Amount),0) LoansColl from " & mTableName & " where type=32 and branchcode=" & mBrcodeStr(mBrcode) & " and status =0 and authorised=1) LoansColl")
-                    ' Union All is left off only after the code equal to mToBrcode. Codes are
-                    ' listed in ascending order, so that is the final select.
-                    If mBrcodeStr(mBrcode) <> mToBrcode Then
+                    ' Union All is left off only after the last code in the list, which is the
+                    ' final select.
+                    If mBrcode < mBrcodeStr.Length - 1 Then
                         strSql.Append(" Union All ")
                     End If
 
@@ -322,7 +326,7 @@ Partial Public Class ClsReport1
                 Try
                     CType(repDef.ReportObjects.Item("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(repDef.ReportObjects.Item("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Cheque Book " & IIf(printStatus = 1, "Print", "RePrint") & " Register For AcNo between " & mStartAcNo & " and " & mEndAcNo & " and Print Date between " & mFromDate.ToString("dd-MMM-yyyy") & " and " & mToDate.ToString("dd-MMM-yyyy")
-                    CType(repDef.ReportObjects.Item("txtSysDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id/Terminal Id : " & mWorkingDate.ToString("dd-MMM-yyyy")
+                    CType(repDef.ReportObjects.Item("txtSysDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & mWorkingDate.ToString("dd-MMM-yyyy")
                     CType(repDef.ReportObjects.Item("txtUserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id/Terminal Id : " & userId & "/" & terminalId
                     ' A groupBy of 1 groups by account type, and any other value groups by print
                     ' date. The two formula flags are always set opposite to each other. The field
