@@ -26,6 +26,7 @@ Partial Public Class ClsReport1
 
         Try
             blnDataFound = False
+            intmonthCount = 1
             ' Counts calendar months inclusively, e.g. 15 Jan to 3 Mar gives a DateDiff of 2, plus
             ' 1 makes 3.
             intNoofMonths = DateDiff(Microsoft.VisualBasic.DateInterval.Month, mStartDate, mEndDate) + 1
@@ -52,15 +53,15 @@ Partial Public Class ClsReport1
             sb.Append(" am.riskcategory,am.riskcategoryType,am.riskcategoryTypeTran,am.riskcategoryTran, ")
             sb.Append(" trnCrTot.countCr,trnCrTot.totcr,trnCrTot.maxcr,trnCrTot.mincr,trnDrTot.countDr,trnDrTot.totdr,trnDrTot.maxdr,trnDrTot.mindr,clg.minClg,clg.maxClg,clg.avgClg,clg.drBalCnt,clg.crBalCnt, ")
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' Balance fallback order: the closing balance on the end date, then the opening
+                ' Balance fallback order: the opening balance on the start date, then the opening
                 ' balance of the earliest later day, then the account's own opening balance.
                 ' Oracle limits rows with rownum because it has no TOP.
-                sb.Append("nvl((select closingbalance from balances b where b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mEndDate, False) & "' and rownum < 2),")
-                sb.Append("nvl((select openingbalance from balances b where b.trndate>'" & GetDateStringForSQL(mEndDate, False) & "' ")
-                sb.Append(" and b.acno = a.acno and rownum < 2 order by b.trndate),nvl(a.openingbalance,0))) OpeningBal ")
+                sb.Append("nvl((select openingbalance from balances b where b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mStartDate, False) & "' and rownum < 2),")
+                sb.Append("nvl((select openingbalance from balances b where b.trndate=(select min(b2.trndate) from balances b2 where b2.acno = a.acno and b2.trndate>'" & GetDateStringForSQL(mStartDate, False) & "') ")
+                sb.Append(" and b.acno = a.acno and rownum < 2),nvl(a.openingbalance,0))) OpeningBal ")
             Else
-                sb.Append("isnull((select top 1 closingbalance from balances b where b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mEndDate, False) & "' ),")
-                sb.Append("isnull((select top 1 openingbalance from balances b where b.trndate>'" & GetDateStringForSQL(mEndDate, False) & "' ")
+                sb.Append("isnull((select top 1 openingbalance from balances b where b.acno=a.acno and b.trndate='" & GetDateStringForSQL(mStartDate, False) & "' ),")
+                sb.Append("isnull((select top 1 openingbalance from balances b where b.trndate>'" & GetDateStringForSQL(mStartDate, False) & "' ")
                 sb.Append(" and b.acno = a.acno order by b.trndate),isnull(a.openingbalance,0))) OpeningBal ")
             End If
             sb.Append(" from accounttype b,accountstatus c,accounts a left outer join")
@@ -187,6 +188,8 @@ Partial Public Class ClsReport1
                     dr("avgbal") = Val(drVar("avgClg") & "")
                     dr("CrBal") = Val(drVar("crBalCnt") & "")
                     dr("DrBal") = Val(drVar("drBalCnt") & "")
+                    is_in_cr = CDec(Val(drVar("totcr") & ""))
+                    is_out_dr = CDec(Val(drVar("totDr") & ""))
                     ''********
                     ''********Calculate turnover
                     If (mchknull <> 0 OrElse (is_in_cr <> 0 Or is_out_dr <> 0)) Then
