@@ -28,7 +28,7 @@ Partial Public Class ClsReport1
         Try
             ' getBankNature picks the table that holds the risk category: 19 and 20 read it from
             ' the customer, any other value from AccountMaster. 15 also applies the risk filter
-            ' even when no selection is given.
+            ' when a selection is given.
             Dim intRiskColName As Integer = getBankNature()
             Dim strSelection As String = GetCodeList(pSelection)
 
@@ -74,7 +74,7 @@ Partial Public Class ClsReport1
                         sSql.Append(" where " & GetIsNullForSQL() & "(am.RiskCategory,0) in (" & strSelection & ") ")
                     End If
                 End If
-                If intRiskColName = 15 Then
+                If intRiskColName = 15 AndAlso strSelection <> "" Then
                     sSql.Append(" where " & GetIsNullForSQL() & "(am.RiskCategory,0) in (" & strSelection & ") ")
                 End If
                 ' Nature 20 groups accounts by customer before account number.
@@ -287,7 +287,8 @@ Partial Public Class ClsReport1
 
                 End Try
             Else
-                Return cReport.m_Report
+                blndata = False
+                Return Nothing
             End If
             blndata = True
             Return cReport.m_Report
