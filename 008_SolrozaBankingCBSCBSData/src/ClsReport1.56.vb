@@ -234,7 +234,7 @@ Partial Public Class ClsReport1
             ' LANVOVEXError.
             objtextObj = objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("RepTitle")
             ' reportTitle is joined straight to "For", so callers supply any trailing space.
-            objtextObj.Text = reportTitle & "For AcNo " & pFAcNo & " to " & pTAcNo & " as on " & mworkingdate.ToString("dd/MM/yyyy")
+            objtextObj.Text = reportTitle & "For AcNo " & pFAcNo & " to " & pTAcNo & " as on " & mgetDate.ToString("dd/MM/yyyy")
             CType(objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBnkName"), TextObject).Text = gStrRepHeader
             CType(objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUseID"), TextObject).Text = userid & " / " & terminalid
 
@@ -278,7 +278,7 @@ Partial Public Class ClsReport1
                 qry.Append(" from accounts a ")
                 qry.Append(" inner join customer c on a.CustomerNumber = c.Code and a.Status <> 9 " & strIncludeQuery & " and a.Actype between " & fromAcType & " and " & toAcType)
                 If fromBranchCode = toBranchCode And fromBranchCode < HOBRANCHCODE Then
-                    qry.Append(" and a.branchcode=" & mbranchcode)
+                    qry.Append(" and a.branchcode=" & fromBranchCode)
                 Else
                     qry.Append(" and a.branchcode between " & fromBranchCode & " and " & toBranchCode)
                 End If
@@ -294,10 +294,14 @@ Partial Public Class ClsReport1
                     Case 1
                         ' Null risk categories become 0, so a selection containing 0 picks
                         ' accounts with no category set.
-                        qry.Append(" and " & GetIsNullForSQL() & "(ac.RiskCategorycr,0) in (" & selectionList & ") ")
+                        If selectionList <> "" Then
+                            qry.Append(" and " & GetIsNullForSQL() & "(ac.RiskCategorycr,0) in (" & selectionList & ") ")
+                        End If
                         qry.Append(" left outer join (select acno,sum(amount) amount from dailytransactions where crdr < 4 and authorised=1 and status=0 group by acno) crd on a.acno = crd.acno ")
                     Case 2
-                        qry.Append(" and " & GetIsNullForSQL() & "(ac.RiskCategory,0) in (" & selectionList & ")  ")
+                        If selectionList <> "" Then
+                            qry.Append(" and " & GetIsNullForSQL() & "(ac.RiskCategory,0) in (" & selectionList & ")  ")
+                        End If
                         qry.Append(" left outer join (select acno,sum(amount) amount from dailytransactions where crdr > 3 and authorised=1 and status=0 group by acno) drd on a.acno = drd.acno ")
                 End Select
                 qry.Append(" order by  a.acno ")
