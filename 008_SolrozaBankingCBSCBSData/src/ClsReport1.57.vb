@@ -58,6 +58,7 @@ Partial Public Class ClsReport1
                 ' BETWEEN includes both ends of the account type and account number ranges.
                 strQuery.Append(" and a.Actype between " & CInt(fromAcType) & " and " & CInt(toAcType))
                 strQuery.Append(" and a.acno Between " & CLng(sAcNo) & " And " & CLng(eAcNo))
+                strQuery.Append(strBaseType)
                 If crDr = 1 Then
                     strQuery.Append(" group by a.basetype,ac.RiskCategoryCr ")
                 Else
@@ -67,7 +68,7 @@ Partial Public Class ClsReport1
                 ExecuteScalar(strQuery.ToString, False)
 
                 strQuery.Length = 0
-                strQuery.Append(" select * from " & tempTableName & " ")
+                strQuery.Append(" select * from " & tempTableName & " order by basetype ")
 
                 dtReportData = OpenDataTable(strQuery.ToString, "", True)
 
@@ -127,7 +128,7 @@ Partial Public Class ClsReport1
             AddToLog("GetAccountRiskCategoryReport", strQuery.ToString)
 
             ' blnData is False when no output rows were built.
-            If objOtherData.Rows.Count = 0 Then blnData = False : Return Nothing
+            If objOtherData Is Nothing OrElse objOtherData.Rows.Count = 0 Then blnData = False : Return Nothing
 
             Try
 
