@@ -143,8 +143,8 @@ Partial Public Class ClsReport1
                     If HvSign = False And HvPhoto = False Then
                         mSqlQuery = " Insert Into " & TableSignature & " select a.branchcode,a.acno,ctt.name,'No' as photo,'No' as sign ,act.alphacode,act.CurrencyCode  from accounts a " _
                    & " inner join customer ctt on a.customernumber = ctt.code " _
-                   & " inner join accounttype act on a.actype = act.code " _
-                   & " where ctt.basetype in (3,4,6) and  ctt.code between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
+                   & " inner join accounttype act on a.actype = act.code  and a.currencycode =act.currencycode " _
+                   & " where ctt.basetype in (3,4,6) and  ctt.code between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null and " & GetIsNullForSQL() & "(status,0) <> 9 ) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
                         Select Case DBType
                             Case DataBaseTypeEnum.ORACLE
                                 ExecuteQuery(mSqlQuery, True, 180)
@@ -165,7 +165,7 @@ Partial Public Class ClsReport1
                     mSqlQuery = mSqlQuery & " select ctt.branchcode,cast(ab.acno as numeric(15)) as  acno ,ctt.name,case when cu.Photo is null then 'No' else 'Yes' end as photo,case  when cu.sign is null then 'No' else 'Yes' end as sign,at.alphacode as Alphacode,at.currencycode as currencyCode  " _
                & IIf(DBType = DataBaseTypeEnum.SQLSERVER, " into " & TableSignature & " ", " ")
 
-                    mSqlQuery = mSqlQuery & " from accounts ab inner join customer  ctt on ab.customernumber = ctt.code  and ab.AcNo between " & mStartAcNo & " and " & mEndAcNo & " and ab.status<>9 " _
+                    mSqlQuery = mSqlQuery & " from accounts ab inner join customer  ctt on ab.customernumber = ctt.code  and ab.AcNo between " & mStartAcNo & " and " & mEndAcNo & " and " & GetIsNullForSQL() & "(ab.status,0) <> 9 " _
                & " inner join accounttype at on ab.basetype = at.basetype and ab.actype = at.code and ab.currencycode = at.currencycode " _
                & " inner join customersignatures cu on ctt.code =cu.custno and  " & GetIsNullForSQL() & "(cu.status,0) <> 9 " _
                & " where ctt.code = ab.customernumber and " & GetIsNullForSQL() & "(ctt.status,0) <> 9   " & mWhereQ & " and ctt.basetype in (1,2,5) " & mCusBrCodeQry & "  "
@@ -206,7 +206,7 @@ Partial Public Class ClsReport1
                     If HvSign = False And HvPhoto = False Then
                         mSqlQuery = " Insert Into " & TableSignature & " select a.branchcode,a.acno,c.name,'No' as photo,'No' as sign ,act.alphacode,act.CurrencyCode  from accounts a " _
                    & " inner join customer c on a.customernumber = c.code " _
-                   & " inner join accounttype act on a.actype = act.code " _
+                   & " inner join accounttype act on a.actype = act.code  and a.currencycode =act.currencycode " _
                    & " where c.basetype in (3,4,6) and  a.acno between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
 
                         Select Case DBType
