@@ -72,9 +72,9 @@ Partial Public Class ClsReport1
                         Strsql = "select " & _
                             " s.acno,s.name, a.clearbalance as rbal,0 as crdr, a.accumulatedint , a.pendingclg," & _
                             " b.code as accode, b.alphacode" & _
-                            " ,(select sum(drawingpower) from limitaccount l,securitydetails sd where l.acno = s.acno and " & GetIsNullForSQL() & "(l.status,0)<>9" & _
+                            " ,(select sum(drawingpower) from limitaccount l where l.acno = s.acno and " & GetIsNullForSQL() & "(l.status,0)<>9" & _
                             ") as drpower" & _
-                            " ,(select sum(amount) from limitaccount l,securitydetails sd " & _
+                            " ,(select sum(amount) from limitaccount l " & _
                             " where l.acno = s.acno and " & GetIsNullForSQL() & "(l.status,0)<>9)" & _
                             " as limitamt" & _
                             " ,0 as code,' ' as descr" & _
