@@ -320,7 +320,7 @@ Partial Public Class ClsReport1
                     ' Options 2 and 3 share one method, and mOptRegister is passed on so it can
                     ' tell them apart.
                     Case 2, 3
-                        If (Trim(mSDate) = "") Or (Trim(mEDate) = "") Then
+                        If (mSDate = #12:00:00 AM#) Or (mEDate = #12:00:00 AM#) Then
                             getRegister = Nothing
                             Exit Function
                         Else
@@ -420,8 +420,11 @@ Partial Public Class ClsReport1
                 Catch ex As Exception
                 End Try
                 blnData = True
+                getAcDir = objCRpt.m_Report
+            Else
+                blnData = False
+                getAcDir = Nothing
             End If
-            getAcDir = objCRpt.m_Report
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "getAcDir", Me.g_modName, True)
         End Try
