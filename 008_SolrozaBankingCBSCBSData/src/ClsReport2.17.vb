@@ -83,7 +83,7 @@ Partial Public Class ClsReport2
             ' There are fourteen cut-off dates plus one more pass for the open band after the last
             ' date. In each pass, a is the lower bound and sdates the upper bound. An empty string
             ' means that bound is unset. Example with three dates D1 < D2 < D3: pass 1 gives due
-            ' <= D1, pass 2 gives D1+1..D2, pass 3 gives D2+1..D3, pass 4 gives due > D3+1, and
+            ' <= D1, pass 2 gives D1+1..D2, pass 3 gives D2+1..D3, pass 4 gives due >= D3+1, and
             ' pass 5 exits. With no dates, pass 1 exits and the report has no rows.
             For I1 = 1 To 15 Step 1
                 a = ""
@@ -93,7 +93,7 @@ Partial Public Class ClsReport2
                         If I1 = 1 Then
                             a = mLimitDueDates(I1).ToString
                         Else
-                            If Not I1 = 14 And Not I1 = 1 Then
+                            If Not I1 = 1 Then
                                 If Not IsNothing(mLimitDueDates(I1)) Then
                                     ' Starting the day after the previous cut-off keeps bands from
                                     ' overlapping. BETWEEN is inclusive, so a due row falls in at
@@ -102,7 +102,7 @@ Partial Public Class ClsReport2
                                     a = ddd.ToString
                                 End If
                             End If
-                            If I1 <> 14 Then
+                            If I1 <> 15 Then
                                 If Not IsNothing(mLimitDueDates(I1)) Then
                                     sdates = mLimitDueDates(I1).ToString
                                 End If
@@ -121,7 +121,7 @@ Partial Public Class ClsReport2
                         Exit For
                     Else
                         Dim dd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
-                        sdates = dd.ToString
+                        a = dd.ToString
                     End If
                 End If
                 ' The account range is inclusive on both ends. A null status counts as 0, so only
@@ -148,7 +148,7 @@ Partial Public Class ClsReport2
                     If I1 = 1 Then
                         lStrSql = lStrSql & " and i.nextduedate<= '" & GetDateStringForSQL(CDate(a), False) & "'"
                     ElseIf I1 > 1 Then
-                        lStrSql = lStrSql & " and i.nextduedate > '" & GetDateStringForSQL(CDate(a), False) & "'"
+                        lStrSql = lStrSql & " and i.nextduedate >= '" & GetDateStringForSQL(CDate(a), False) & "'"
                     End If
                 ElseIf a = "" Or sdates = "" Then
                     GoTo NxtLooP
@@ -214,8 +214,7 @@ NxtLooP:
             ' with its two summary subreports is used.
             If mchkSum Then
                 If lrsCall.GetReport(74, RptFileTypeEnum.CR9, True) Then
-                    ' Any error while filling the report is caught and ignored. The report is
-                    ' still returned with whatever was set before the failure.
+                    ' Any error while filling the report is passed on to the caller.
                     Try
                         ' The summary subreport and the main report read the same table.
                         lrsCall.m_Report.Subreports.Item("rptInspectionClubSummery").Database.Tables(0).SetDataSource(lRdoCustomer)
@@ -233,7 +232,7 @@ NxtLooP:
 
 
                     Catch ex As Exception
-
+                        Throw
                     End Try
                     ' This is set when the template loads, even if no band returned rows.
                     blndata = True
@@ -280,7 +279,7 @@ NxtLooP:
                         End If
 
                     Catch ex As Exception
-
+                        Throw
                     End Try
 
                     blndata = True
@@ -292,7 +291,7 @@ NxtLooP:
             Return lrsCall.m_Report
 
         Catch ex As Exception
-            ' Any failure outside the report-filling blocks is wrapped with the method and module
+            ' Any failure, including one while filling the report, is wrapped with the method and module
             ' name and rethrown.
             Throw LANVOVEXError(ex, "GetInspectionSlab", g_modName, True)
         End Try
