@@ -86,7 +86,7 @@ Partial Public Class ClsReport2
                     tmpSQL = " Create Table " & TemLimitSlab & " AS " _
                         & " select b.acno as sacno,b.acno,s.name, nvl((select closingbalance from balances where acno=s.acno and branchcode=s.branchcode and trndate='" & GetDateStringForSQL(pTDate, False) & "'), " _
                         & " nvl((select openingbalance from balances a1 where acno=s.acno and branchcode=s.branchcode and trndate = " _
-                        & "(Select Max(TrnDate) From Balances a2 where a1.acno = a2.acno and a1.branchcode = a2.branchCode and trndate>'" & GetDateStringForSQL(pTDate, False) & "')),b.clearbalance)) clearbalance,b.accumulatedint,b.pendingclg," _
+                        & "(Select Min(TrnDate) From Balances a2 where a1.acno = a2.acno and a1.branchcode = a2.branchCode and trndate>'" & GetDateStringForSQL(pTDate, False) & "')),b.clearbalance)) clearbalance,b.accumulatedint,b.pendingclg," _
                         & "   c.code,c.alphacode,c.accountname,' ' as crdr,c.code as accode, ' ' as s1,' ' as s2, " _
                         & " (select  sum(drawingpower) from limitaccount where  acno = s.acno and (nvl(status,0)<>9 or status = null) " & xstr & ") as drpower, " _
                         & " (select sum(amount) from limitaccount where acno = s.acno and (nvl(status,0)<>9 or status = null) " & xstr & ") as limitamt, " _
@@ -306,7 +306,7 @@ Partial Public Class ClsReport2
                 ' above TotalAmount are counted in the slab text but have no detail rows. j
                 ' becomes the IsForSummary column on every row: 1 when mDetail is True, 0
                 ' otherwise.
-                tmpSQL = " Select  *," & j & " as IsForSummary from " & TemLimitSlab _
+                tmpSQL = " Select  t.*," & j & " as IsForSummary from " & TemLimitSlab & " t" _
                     & " Where LimitAmt between " & Amt1 & " and " & TotalAmount & " "
                 AddToLog("GetLimitWise", tmpSQL)
                 dTable = OpenDataTable(tmpSQL, "", True)
@@ -319,7 +319,7 @@ Partial Public Class ClsReport2
                     CType(mRpt.m_Report.ReportDefinition.Sections(1).ReportObjects.Item("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Limit Slab Wise Balance Report As On Date : " & mWorkingDate.ToString("dd-MM-yyyy") & " "
                     CType(mRpt.m_Report.ReportDefinition.Sections(1).ReportObjects.Item("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
                     CType(mRpt.m_Report.ReportDefinition.Sections(1).ReportObjects.Item("txtacno"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "A/c Opening Date from " & pFDate.ToString("dd-MM-yyyy") & " To " & pTDate.ToString("dd-MM-yyyy") & "  And A/c No Between : " & mSacno & " To " & mEacno
-                    CType(mRpt.m_Report.ReportDefinition.Sections(1).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Date-Time : " & Today.ToString("dd/MM/yyyy HH:mm")
+                    CType(mRpt.m_Report.ReportDefinition.Sections(1).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Date-Time : " & Now.ToString("dd/MM/yyyy HH:mm")
                 Catch ex As Exception
 
                 End Try
@@ -366,7 +366,7 @@ Partial Public Class ClsReport2
                     CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtbankname"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Sanction Limit Wise Balance Report As On Date : " & mWorkingDate.ToString("dd-MM-yyyy") & "  "
                     CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
-                    CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Date-Time : " & Today.ToString("dd/MM/yyyy HH:mm")
+                    CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Date-Time : " & Now.ToString("dd/MM/yyyy HH:mm")
                     CType(mRpt.m_Report.Subreports("rptLimitSlabSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtacno"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "A/c No Between : " & mSacno & " To " & mEacno
                     ''''''''''''''''''''''''''''''''''''sub report setup
                     mRpt.m_Report.Subreports("rptLimitSlabSummery").DataDefinition.FormulaFields.Item("p1").Text = Amt1
@@ -390,7 +390,7 @@ Partial Public Class ClsReport2
                     CType(mRpt.m_Report.Subreports("rptLimitSlabClubSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtbankname"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(mRpt.m_Report.Subreports("rptLimitSlabClubSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Sanction Limit Wise Balance Report As On Date : " & mWorkingDate.ToString("dd-MM-yyyy") & "  "
                     CType(mRpt.m_Report.Subreports("rptLimitSlabClubSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
-                    CType(mRpt.m_Report.Subreports("rptLimitSlabClubSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Date-Time : " & Today.ToString("dd/MM/yyyy HH:mm")
+                    CType(mRpt.m_Report.Subreports("rptLimitSlabClubSummery").ReportDefinition.Sections(2).ReportObjects.Item("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Date-Time : " & Now.ToString("dd/MM/yyyy HH:mm")
                     ''''''''''''''''''''''''''''''''''''sub report setup
                     mRpt.m_Report.Subreports("rptLimitSlabClubSummery").DataDefinition.FormulaFields.Item("p1").Text = Amt1
                     mRpt.m_Report.Subreports("rptLimitSlabClubSummery").DataDefinition.FormulaFields.Item("p2").Text = Amt2
