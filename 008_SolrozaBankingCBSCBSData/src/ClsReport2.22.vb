@@ -302,7 +302,7 @@ Partial Public Class ClsReport2
             ' Nothing without loading a report.
             If dtAcc.Rows.Count > 0 Then
                 mBRNAME = dtAcc.Rows(0)("BranchName") & ""
-                mBRCITY = dtAcc.Rows(0)("City")
+                mBRCITY = dtAcc.Rows(0)("City") & ""
                 mCustClose = dtAcc.Rows(0)("Status")
                 biccode = dtAcc.Rows(0)("biccode") & ""
                 MICRForDisp = dtAcc.Rows(0)("MICRForDisp") & ""
@@ -344,8 +344,9 @@ Partial Public Class ClsReport2
                 lBal = curOpBal
                 ' The closing balance is worked out in a first pass so that every detail row can
                 ' carry the same CloseBal. Example: opening 1000, a credit of 200 and a debit of
-                ' 50 give 1150. A ttype 26 credit counts only when intBaseType is 6. A ttype 26
-                ' debit counts only when intBaseType is 6, or intBaseType is 5 with bankNature 14.
+                ' 50 give 1150. A ttype 26 credit counts only when intBaseType is 6. A debit with
+                ' ttype 26 or voucher type 1012 counts only when intBaseType is 6, or intBaseType
+                ' is 4 or 5 with bankNature 14.
                 ' Changing these rules here without changing the second loop makes the closing
                 ' figure disagree with the last running balance.
                 For k = 0 To dtParty.Rows.Count - 1
@@ -361,8 +362,8 @@ Partial Public Class ClsReport2
                             lBal += Val(dtParty.Rows(k)(6))
                         End If
                     Else
-                        If intTrType = 26 Then
-                            If intBaseType = 6 OrElse (intBaseType = 5 AndAlso bankNature = 14) Then
+                        If intTrType = 26 OrElse Val(dtParty.Rows(k)("vouchertype") & "") = 1012 Then
+                            If intBaseType = 6 OrElse ((intBaseType = 5 OrElse intBaseType = 4) AndAlso bankNature = 14) Then
                                 lBal -= Val(dtParty.Rows(k)(6))
                             End If
                         Else
@@ -957,7 +958,7 @@ Partial Public Class ClsReport2
                         Catch ex As Exception
                         End Try
                         Try
-                            CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Address1"), TextObject).Text = txtBuff.ToString
+                            CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Address1"), TextObject).Text = txtBuff.ToString.Replace("''", "'")
                         Catch ex As Exception
                         End Try
                         Try
@@ -1175,7 +1176,7 @@ Partial Public Class ClsReport2
                         CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("SystemTime"), TextObject).Text = " Time " & TimeOfDay.ToString("HH:mm")
                         CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("txtBrPhoneNo"), TextObject).Text = strMyPhnNo
                         If Not intBaseType = 1 Then
-                            CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("Address1"), TextObject).Text = txtBuff.ToString
+                            CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("Address1"), TextObject).Text = txtBuff.ToString.Replace("''", "'")
                             objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("Address1").ObjectFormat.EnableSuppress = False
                             objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("Text9").ObjectFormat.EnableSuppress = False
 
@@ -1230,9 +1231,15 @@ Partial Public Class ClsReport2
                     ' The last five locker rent changes for the account's locker type at its
                     ' branch are listed, newest first. Only Locker rows with AUTO above 0 are
                     ' used.
+                    If DBType = 2 Then
+                        strSql12 = "select * from (select lh.BranchCode,lh.LockerType,lh.NewLockerRent,lh.NewPeriod,lh.OldLockerRent,lh.OldPeriod,lH.trndate " & _
+                                       " from Locker LC , lockerrenthistory LH " & _
+                                       " where LC.acno = " & dblStartAcNo & " And LC.BranchCode = LH.BranchCode  and lc.LockerType = lh.LockerType and lc.AUTO > 0 order by lh.trndate desc) where rownum <= 5 "
+                    Else
                     strSql12 = "select top 5  lh.BranchCode,lh.LockerType,lh.NewLockerRent,lh.NewPeriod,lh.OldLockerRent,lh.OldPeriod,lH.trndate " & _
                                    " from Locker LC , lockerrenthistory LH " & _
                                    " where LC.acno = " & dblStartAcNo & " And LC.BranchCode = LH.BranchCode  and lc.LockerType = lh.LockerType and lc.AUTO > 0 order by lh.trndate desc "
+                    End If
 
                     dtTemp = OpenDataTable(strSql12, , True)
                     Try
