@@ -59,7 +59,7 @@ Partial Public Class ClsReport2
             strSQL &= " union all "
             strSQL &= " select a.customernumber,a.acno,a.branchcode,null as trndate,'' as transactiontype,0 as amount,s.entrydate as Marktime,b.alphacode as MarkOpr,0 as marknode,"
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                strSQL &= "lpad('Customer Mark','',50) "
+                strSQL &= "rpad('Customer Mark',50) "
             Else
                 strSQL &= "'Customer Mark' as reason "
             End If
@@ -154,6 +154,7 @@ Exit_Function:
                 ' Oracle needs real tables, so names get the time as hhmmss plus a number from 0
                 ' to 999, for example tmpAcView093015427. Any leftover table with the same name is
                 ' dropped first.
+                Randomize()
                 gTodayTrnAcView = "tmpAcView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
                 gTodayTrnGLView = "tmpGLView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
                 DropTableExist(gTodayTrnAcView, True)
