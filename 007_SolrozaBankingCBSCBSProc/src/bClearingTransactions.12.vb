@@ -197,7 +197,7 @@ Partial Public Class bClearingTransactions
                                                 ' on.
                                                 If Amount >= (.InstalmentAmount) Then
                                                     If (Amount - LoanRecPenal) >= 0 Then
-                                                        ReleaseClearing = .MarkPaidDateInRepaySchd(Acno, Amount - LoanRecPenal, .InstalmentAmount, ValueDate, 0, False)
+                                                        ReleaseClearing = .MarkPaidDateInRepaySchd(mAcno, Amount - LoanRecPenal, .InstalmentAmount, ValueDate, 0, False)
                                                     End If
                                                 End If
                                             End If
@@ -231,7 +231,7 @@ Partial Public Class bClearingTransactions
                                 'Valid=1 for third party receipt amount
                                 If VoucherType = 5 Then
                                     objGov = New bTrnGovernment
-                                    If objGov.GetRecord(ValueAuto, ValueDate, BranchCode) Then
+                                    If objGov.GetRecord(mCrValueAuto, vrTrnDate, BranchCode) Then
                                         objGov.Valid = 1
                                         objGov.InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
@@ -240,7 +240,7 @@ Partial Public Class bClearingTransactions
                                 'valid=1 means receipt from clearing
                                 If VoucherType = 9 Then
                                     objUtility = New bTrnUtility
-                                    If objUtility.GetRecord(ValueAuto, ValueDate, BranchCode) Then
+                                    If objUtility.GetRecord(mCrValueAuto, vrTrnDate, BranchCode) Then
                                         objUtility.Valid = 1
                                         objUtility.InsertUpdateRecord(DataUpdateEnum.Update)
                                     End If
