@@ -453,11 +453,13 @@ Partial Public Class bClearingTransactions
                                 blnTranFlag = .Item(intCnt).InsertUpdateRecord(DataUpdateEnum.Update)
                                 If blnTranFlag = False Then
                                     ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0346") & "|"
+                                    InsertMultiple_Cr_In_Daily = False
                                     Exit For
                                 End If
                             Else
                                 blnTranFlag = False
                                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0348") & "|"
+                                InsertMultiple_Cr_In_Daily = False
                                 Exit Function
                             End If
 
@@ -481,10 +483,12 @@ Partial Public Class bClearingTransactions
 
                         Else
                             blnTranFlag = False
+                            InsertMultiple_Cr_In_Daily = False
                             ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0349") & "|"
                         End If
                     Else
                         blnTranFlag = False
+                        InsertMultiple_Cr_In_Daily = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0350") & "|"
                     End If
 
