@@ -30,7 +30,7 @@ Partial Public Class bClearingTransactions
             strPostingTrnLst = Split(vrPostingTrnLst, "|")
             Post_ReleaseIndividualClearing = True
 
-            If UBound(strPostingTrnLst) < 0 Then
+            If UBound(strPostingTrnLst) < 1 Then
                 Post_ReleaseIndividualClearing = False
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0351")
                 Exit Function
@@ -61,6 +61,7 @@ Partial Public Class bClearingTransactions
                 ''Post Debit Transaction
                 If Posting_Cr = ClearingPostCreditEnum.PostClearing Then
                     If Not PostClearing(lngBranch, vrClearingType, , lngTrnAuto) Then
+                        Post_ReleaseIndividualClearing = False
                         strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0352"), lngTrnAuto)
                         RaiseEvent PostCreditEvent(strEventMsg)
                     End If
@@ -68,6 +69,7 @@ Partial Public Class bClearingTransactions
                 ''Release Transaction
                 ElseIf Posting_Cr = ClearingPostCreditEnum.ReleaseClearing Then
                     If Not ReleaseClearing(lngBranch, vrClearingType, , lngTrnAuto) Then
+                        Post_ReleaseIndividualClearing = False
                         strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0353"), lngTrnAuto)
                         RaiseEvent PostCreditEvent(strEventMsg)
                     End If
