@@ -346,7 +346,7 @@ ErrPart:
 
             arrAutho = Split(vTransList, "|")
             PassTrnGlobally = False 'in the case that vTransList shld be an empty string
-            OptVal = False 'vTransList shld be a valid string
+            OptVal = True
             For ctr = 0 To UBound(arrAutho) - 1
                 arrDetails = Split(arrAutho(ctr), "^")
                 lgrnAuto = arrDetails(0)
@@ -380,9 +380,8 @@ ErrPart:
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
             Next ctr
-            ' This line is reached whenever the loop finishes, so the result is True even when
-            ' entries failed, and also for an empty list. Failures show only in the raised events.
-            OptVal = True
+            ' The result is False when any entry failed, and True for an empty list. Failures are
+            ' also reported through the raised events.
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassTrnGlobally", gModuleName)
         End Try
