@@ -1626,7 +1626,7 @@ Public Class bForwardBooking
             BrCode = Me.AuthorisationNode
             lgAutho = Split(vTransList, "|")
             PassTrnGlobally = False
-            bln = False
+            bln = True
             ' The loop stops one short of UBound, so every entry must be followed by "|". For
             ' "12^345^7|12^346^7|", Split gives three parts and only the first two are processed;
             ' an entry with no trailing "|" is skipped.
@@ -1661,9 +1661,8 @@ Public Class bForwardBooking
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
             Next
-            ' The result is True whenever the loop finishes. Failures of single entries are
-            ' reported only through PostCreditEvent.
-            bln = True
+            ' The result is False when any entry failed. Failures of single entries are also
+            ' reported through PostCreditEvent.
             PassTrnGlobally = bln
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassTrnGlobally", g_modName)
