@@ -249,6 +249,7 @@ Partial Public Class uDailyTransactions
             If MyTrnLoanObj.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True Then
                 MarkLoanInstallmentReversal = True
 
+                OrgTrnDate = FetchWorkingDate(lgBranchId) 'Always Record in Accounts as Working Date
                 AcNo = dblOrgAcno
                 BranchCode = lgBranchId
                 TrnDate = OrgTrnDate
@@ -410,6 +411,7 @@ Partial Public Class uDailyTransactions
                 Else
                     MarkLoanInt_Pen_ChgReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0385"))    'Account Closing Outward Trn failed
+                    Exit Function
                 End If
 
                 'Terminating call for Special Transaction
