@@ -117,6 +117,7 @@ Partial Public Class bDailyTransactions
                 Else
                     MarkLoanInt_Pen_ChgReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357")) 'Error in transaction
+                    Exit Function
                 End If
 
                 'Mark the special transaction table
@@ -301,6 +302,7 @@ Partial Public Class bDailyTransactions
             Else
                 MarkLoanIntReversal_forRecvPay = False
                 RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357")) 'Error in transaction
+                Exit Function
             End If
 
             '---Insert records 1) int ac paid for the loan ac debit    crn=loan ac
@@ -325,6 +327,7 @@ Partial Public Class bDailyTransactions
             Else
                 MarkLoanIntReversal_forRecvPay = False
                 RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357")) 'Error in transaction
+                Exit Function
             End If
 
 
