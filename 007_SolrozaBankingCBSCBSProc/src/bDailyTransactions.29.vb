@@ -470,6 +470,7 @@ Partial Public Class bDailyTransactions
                 Else
                     MarkLoanPrincipleReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0357")) 'Error in transaction
+                    Exit Function
                 End If
 
                 '-- Mark the update in spl tran table in VO part
