@@ -236,7 +236,7 @@ Partial Public Class bDailyTransactions
                             CorrectionNode = pDelNode
                             DeleteFlag = 1
                             FillRs()
-                            MarkRelatedEntriesForDeletionForRD_TD = clsDailyDB.InsertUpdateRecord(rsMain)
+                            If Not clsDailyDB.InsertUpdateRecord(rsMain) Then MarkRelatedEntriesForDeletionForRD_TD = False
                         End If
                     End If
                 Next
