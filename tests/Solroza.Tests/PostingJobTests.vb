@@ -175,6 +175,29 @@ Public Class PostingJobTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ANormalAsciiBatchEndingInItsSeparatorIsPostedAndReportedDone()
+        Client.Run(AddressOf NormalAsciiScenario)
+    End Sub
+
+    ' The voucher data of a normal ASCII file as its processing hands it on (AcNo^CrDr^Amount^ChequeNumber^
+    ' ChequeDate^Particulars, each record ending in "|"), two credits: both posted and the batch reported
+    ' done; then rejected, so no other test meets them waiting.
+    Private Shared Sub NormalAsciiScenario()
+        CreatePostingProcedures()
+        OpenHead(CrHead, "J07 TRANSFER CREDITS")
+        Const Pending As String = "select auto from dailytransactions where particulars = 'J07 NDC' and status = 0 and branchcode = 1001"
+        Dim before As Integer = Rows(Pending).Rows.Count
+        Dim data As String = CrHead & "^3^15^0^" & WorkingDate & "^J07 NDC|" & CrHead & "^3^20^0^" & WorkingDate & "^J07 NDC|"
+        Assert.True(New uDailyTransactions().MakeEntryOFNormalAsciiData(1001, 1, 3, data))
+        Dim posted As DataTable = Rows(Pending)
+        Assert.Equal(before + 2, posted.Rows.Count)
+        For Each v As DataRow In posted.Rows
+            Dim rejecter As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
+            Assert.True(rejecter.RejectTrn(1001, CInt(v("auto")), EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
+        Next
+    End Sub
+
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
         Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J07 TRANSFER")
