@@ -436,10 +436,9 @@ Partial Public Class bDailyTransactions
                                         ' reference field 2, the commission field 3, the
                                         ' beneficiary identity field 15, and field 16 is not read.
                                         rstParts = Split(objTrnSpl.Particulars, "|")
-                                        ' The offsets below reach UBound - 15, so they need at
-                                        ' least 16 fields. A string with 3 to 15 fields raises an
-                                        ' index error that the Catch rethrows.
-                                        If UBound(rstParts) > 1 Then
+                                        ' The offsets below reach UBound - 15, so they are read
+                                        ' only when there are at least 16 fields.
+                                        If UBound(rstParts) >= 15 Then
                                             PointerTrans.BeneficiaryName = rstParts(0)
                                             ' Val yields 0 for a missing or non-numeric commission
                                             ' field, and a zero commission posts no commission
