@@ -126,6 +126,13 @@ Partial Public Class uDailyTransactions
                                                 crmed = mlimitamount * RCP.CrMediumRiskAmount
                                                 crlow = mlimitamount * RCP.CrLowRiskAmount
 
+                                            Case Else
+                                                drhigh = RCP.DrHighRiskAmount
+                                                drmed = RCP.DrMediumRiskAmount
+                                                drlow = RCP.DrLowRiskAmount
+                                                crhigh = RCP.CrHighRiskAmount
+                                                crmed = RCP.CrMediumRiskAmount
+                                                crlow = RCP.CrLowRiskAmount
                                         End Select
                                     End If
 
