@@ -441,8 +441,7 @@ Public Class bRiskCategoryParameters
                                 CrMRiskAmt = bizRiskCategoryParameters.CrMediumRiskAmount
                                 CrLRiskAmt = bizRiskCategoryParameters.CrLowRiskAmount
                             Else
-                                ' Base types not listed here leave all six thresholds at 0, so any
-                                ' positive turnover plus today's total exceeds them.
+                                ' Base types not listed here use the stored amounts as they stand.
                                 Select Case rsAccount.Rows(0).Item("basetype")
                                     Case BaseTypeEnum.Term_Deposits, BaseTypeEnum.Saving_Bank_Current
                                         DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
@@ -466,6 +465,13 @@ Public Class bRiskCategoryParameters
                                         CrHRiskAmt = limitAmt * bizRiskCategoryParameters.CrHighRiskAmount
                                         CrMRiskAmt = limitAmt * bizRiskCategoryParameters.CrMediumRiskAmount
                                         CrLRiskAmt = limitAmt * bizRiskCategoryParameters.CrLowRiskAmount
+                                    Case Else
+                                        DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
+                                        DrMRiskAmt = bizRiskCategoryParameters.DrMediumRiskAmount
+                                        DrLRiskAmt = bizRiskCategoryParameters.DrLowRiskAmount
+                                        CrHRiskAmt = bizRiskCategoryParameters.CrHighRiskAmount
+                                        CrMRiskAmt = bizRiskCategoryParameters.CrMediumRiskAmount
+                                        CrLRiskAmt = bizRiskCategoryParameters.CrLowRiskAmount
                                 End Select
                             End If
 

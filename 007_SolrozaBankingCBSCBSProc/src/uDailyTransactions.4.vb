@@ -657,8 +657,8 @@ Partial Public Class uDailyTransactions
                                             ' SSI accounts use them as flat amounts. NRI
                                             ' accounts scale them by the total limit on the
                                             ' transaction date: a limit of 500,000 with a factor
-                                            ' of 0.8 gives 400,000. Any other base type leaves
-                                            ' all six thresholds at 0.
+                                            ' of 0.8 gives 400,000. Any other base type uses
+                                            ' them as flat amounts too.
                                             If _BankNature = BankNatureEnum.Raldeza_Bank Then
                                                 curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
                                                 curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
@@ -692,6 +692,13 @@ Partial Public Class uDailyTransactions
                                                         curHighRiskCreditAmt = LimitAmount * objRiskPara.CrHighRiskAmount
                                                         curMediumRiskCreditAmt = LimitAmount * objRiskPara.CrMediumRiskAmount
                                                         curLowRiskCreditAmt = LimitAmount * objRiskPara.CrLowRiskAmount
+                                                    Case Else
+                                                        curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
+                                                        curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
+                                                        curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount
+                                                        curHighRiskCreditAmt = objRiskPara.CrHighRiskAmount
+                                                        curMediumRiskCreditAmt = objRiskPara.CrMediumRiskAmount
+                                                        curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
                                                 End Select
                                             End If
 
