@@ -437,6 +437,7 @@ Bye:
                 ElseIf ChkForInt = 2 Then
                     ErrorStr += GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0141") & "|"
                 End If
+                IsValidIntMatDistributionPct = False
             End If
             Exit Function
         Catch ex As Exception
