@@ -49,16 +49,16 @@ Partial Public Class ClsReport1
                 ' requests within the entry-date range. Any other value lists both and leaves the
                 ' title's status word empty.
                 If mRepOption = 0 Then
-                    mSqlCmd = mSqlCmd & " and isnull(c.asciigenerated,0) = 0 "
+                    mSqlCmd = mSqlCmd & " and " & GetIsNullForSQL() & "(c.asciigenerated,0) = 0 "
                     mSetReportName = "Pending"
 
                 ElseIf mRepOption = 1 Then
-                    mSqlCmd = mSqlCmd & " and isnull(c.asciigenerated,0) = 1   "
+                    mSqlCmd = mSqlCmd & " and " & GetIsNullForSQL() & "(c.asciigenerated,0) = 1   "
                     mSqlCmd = mSqlCmd & " and c.entrydate between '" & GetDateStringForSQL(FDate, False) & "' and  " & "'" & GetDateStringForSQL(ToDate, False) & "' "
                     mSetReportName = "Donwloaded"
 
                 Else
-                    mSqlCmd = mSqlCmd & " and (isnull(c.asciigenerated,0) = 0 or (isnull(c.asciigenerated,0) = 1   "
+                    mSqlCmd = mSqlCmd & " and (" & GetIsNullForSQL() & "(c.asciigenerated,0) = 0 or (" & GetIsNullForSQL() & "(c.asciigenerated,0) = 1   "
                     mSqlCmd = mSqlCmd & " and c.entrydate between '" & GetDateStringForSQL(FDate, False) & "' and  " & "'" & GetDateStringForSQL(ToDate, False) & "')) "
 
                 End If
@@ -269,7 +269,10 @@ Partial Public Class ClsReport1
         If mToDate = mTodayDate Then
             mStrqry = " INSERT INTO " & strTmpTableName & _
             " select trndate,branchcode,Acno,Depositnumber,status,type,crdr,amount,particulars,scrollid,tdbatchnumber,authorised,fundstrf" & _
-            " From dailytransactions where status = 0 and authorised = 1 and vouchertype <> 1054 and branchcode = " & mBranchcode & " and type in(21,26) "
+            " From dailytransactions where status = 0 and authorised = 1 and vouchertype <> 1054 and type in(21,26) "
+            If mBranchcode <> HOBRANCHCODE Then
+                mStrqry = mStrqry & " and branchcode = " & mBranchcode
+            End If
             ExecuteQuery(mStrqry, False, 180)
 
         End If
