@@ -178,7 +178,7 @@ Partial Public Class ClsReport1
 
                     If HvSign = False And HvPhoto = False Then
                         mSqlQuery = " Insert Into " & TableSignature & " select ctt.branchcode,ab.acno as  acno ,ctt.name,'No' as photo,'No' as sign,at.alphacode as Alphacode,at.currencycode as currencyCode "
-                        mSqlQuery = mSqlQuery & " from Accounts ab inner join customer ctt on ab.customernumber = ctt.code and ab.AcNo between " & mStartAcNo & " and " & mEndAcNo & " and ab.status<>9 " _
+                        mSqlQuery = mSqlQuery & " from Accounts ab inner join customer ctt on ab.customernumber = ctt.code and ab.AcNo between " & mStartAcNo & " and " & mEndAcNo & " and " & GetIsNullForSQL() & "(ab.status,0) <> 9 " _
                    & " inner join accounttype at on ab.basetype = at.basetype and ab.actype = at.code and ab.currencycode = at.currencycode " _
                    & " where ctt.code = ab.customernumber and ctt.basetype in (1,2,5) and " & GetIsNullForSQL() & "(ctt.status,0) <> 9  " & mCusBrCodeQry & "  and ctt.code not in (select custno from customersignatures cu where " & GetIsNullForSQL() & "(cu.status,0) <> 9 ) "
                         Select Case DBType
@@ -207,7 +207,7 @@ Partial Public Class ClsReport1
                         mSqlQuery = " Insert Into " & TableSignature & " select a.branchcode,a.acno,c.name,'No' as photo,'No' as sign ,act.alphacode,act.CurrencyCode  from accounts a " _
                    & " inner join customer c on a.customernumber = c.code " _
                    & " inner join accounttype act on a.actype = act.code  and a.currencycode =act.currencycode " _
-                   & " where c.basetype in (3,4,6) and  a.acno between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
+                   & " where c.basetype in (3,4,6) and  a.acno between " & mStartAcNo & " and " & mEndAcNo & "  and a.acno not in (select acno from signatures where acno is not null and " & GetIsNullForSQL() & "(status,0) <> 9 ) and " & GetIsNullForSQL() & "(a.status,0) <> 9  " & mBrCodeQry
 
                         Select Case DBType
                             Case DataBaseTypeEnum.ORACLE
