@@ -187,6 +187,8 @@ Partial Public Class ClsReport1
                             Try
                                 If RptTrn.Rows.Count = 0 Then
                                     blnData = True
+                                    .Close()
+                                    .Dispose()
                                     GetTurnOver = Nothing
                                     Exit Function
                                 End If
@@ -217,6 +219,8 @@ Partial Public Class ClsReport1
                         Try
                             If RptTrn.Rows.Count = 0 Then
                                 blnData = True
+                                .Close()
+                                .Dispose()
                                 GetTurnOver = Nothing
                                 Exit Function
                             End If
