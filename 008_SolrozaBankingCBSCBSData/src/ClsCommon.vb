@@ -755,7 +755,7 @@ ExitPoint:
                     " 0.00 TotDue,0.00 TotRec,0.00 NetDuePrn,0.00 NetDueInt,0.00 NetDueChg,0.00 NetDuePenal,0.00 LoanOverDue,0.00 LimitOverDue,0 as OverDueInstall, " & _
                     " (SELECT rp.instalmentdate from loanrepaymentsschedule rp where rp.acno=m.acno and rp.serialno=ld.paidinstalment+1) as DueFrom, " & _
                     " nvl(b.clearbalance,0)+nvl(b.pendingclg,0) as Balance,'                                                  ' Remarks ,Ac.Purpose , nvl(a.intgracePeriod,0)  as intgracePeriod ,nvl(b.InterestIndDr,0) as InterestIndDr , " & _
-                    " case when nvl(b.DrInterestApplDate,'')='' then to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') else b.DrInterestApplDate end  as  DrInterestApplDate "
+                    " case when b.DrInterestApplDate is null then to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') else b.DrInterestApplDate end  as  DrInterestApplDate "
 
                 mSqlStr = mSqlStr & " from accounts m, accountmaster b, loandetails ld, accounttype a, AccountCodes ac " & _
                     " where m.acno = b.acno and m.acno =ld.acno and m.actype = a.code and m.currencycode=a.currencycode and b.acno = ac.acno and  a.basetype =5 and m.authorised =0 and nvl(m.status,0) <>9 and m.acno between " & inpSAcno & " and " & inpEAcno
