@@ -21,8 +21,7 @@ Partial Public Class ClsReport1
         Dim oReport As New clsCallReport
         Dim odt As New DataTable
         Try
-            ' If the template fails to load, m_Report is returned as it stands and blnData is not
-            ' touched.
+            ' If the template fails to load, Nothing is returned with blnData False.
             If oReport.GetReport(5, RptFileTypeEnum.Crystal, True) Then
 
                 If mOptRegister = 2 Then
@@ -149,6 +148,9 @@ Partial Public Class ClsReport1
                     Return Nothing
 
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
 
             Return oReport.m_Report
@@ -212,6 +214,9 @@ Partial Public Class ClsReport1
 
                 blnData = True
 
+            Else
+                blnData = False
+                Return Nothing
             End If
             Return oReport.m_Report
         Catch ex As Exception
@@ -285,6 +290,9 @@ Partial Public Class ClsReport1
 
                 blnData = True
 
+            Else
+                blnData = False
+                Return Nothing
             End If
             Return oReport.m_Report
         Catch ex As Exception
