@@ -38,8 +38,8 @@ Partial Public Class ClsReport1
                 dttable = OpenDataTable(THeader, "", True)
                 AddToLog("getremark", THeader)
                 ' An empty result returns Nothing with blnData False, so callers must test blnData
-                ' before showing the report. If GetReport fails, blnData is never assigned and the
-                ' report object is still returned.
+                ' before showing the report. If GetReport fails, Nothing is returned with blnData
+                ' False.
                 If dttable.Rows.Count <= 0 Then
                     blnData = False
                     objRep.m_Report.Close()
@@ -62,6 +62,9 @@ Partial Public Class ClsReport1
                     End Try
                     blnData = True
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
             getremark = objRep.m_Report
         Catch ex As Exception
@@ -108,6 +111,9 @@ Partial Public Class ClsReport1
                     ' A non-empty result always returns the loaded report with blnData True.
                     blnData = True
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
             GetCustomerPartnerList = objRep.m_Report
         Catch ex As Exception
