@@ -62,6 +62,10 @@ Public Class RemittanceJobTests
             printed.PrintStatus = 1 : printed.PrintedBy = 1
             Assert.True(printed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Next
+        ' The DD issue register from the 1st to the working date lists each of the day's drafts once.
+        Dim found As Boolean
+        Dim register = New ClsReport1("MAIN", "PUNE", "MH").getRemmitanceQuery(found, Br, 1, DDHead, #12/1/2026#, WorkingDate, 1001, 1001, first, first + 1, 0D, 0D, 1, WorkingDate, "admin", 3)
+        Assert.Equal({first, first + 1}, DirectCast(register.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("instrumentnumber"))).ToArray())
         Dim dd1 As New bGLPL
         Assert.True(dd1.GetRecord(DDHead))
         Assert.Equal(dd0.ClearBalance + 10000D, dd1.ClearBalance)
