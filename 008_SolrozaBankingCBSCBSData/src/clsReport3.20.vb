@@ -275,7 +275,7 @@ Partial Public Class clsReport3
                             ' used.
                             strSQL = " " & strSQL & " " & IIf(i <> 0, " Union ALL ", " ") & " Select p.customernumber as code,p.name ,p.actype,p.alphacode,p.accountName,sum(p.balance) as balance,p.SelDate,p.NoofAutomaticRenewal from " & _
                            " (select a.customernumber, a.acno,a.Name ,a.actype, cast('" & GetDateStringForSQL(CDate(mSlab(i)), False) & "' as datetime)  as SelDate,at.AlphaCode,at.AccountName, " & _
-                           " " & GetIsNullForSQL() & "((select openingbalance from balances where acno = a.acno and trndate > '" & GetDateStringForSQL(CDate(mSlab(i)), False) & "' And RowNum = 1 order by trndate),a.OpeningBalance) as Balance," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal " & _
+                           " " & GetIsNullForSQL() & "((select openingbalance from balances where acno = a.acno and trndate = (select min(b2.trndate) from balances b2 where b2.acno = a.acno and b2.trndate > '" & GetDateStringForSQL(CDate(mSlab(i)), False) & "') And RowNum = 1),a.OpeningBalance) as Balance," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal " & _
                            " from accounts a ,accounttype at " & _
                            " where a.actype = at.code " & _
                            strAdvanceBorro & _
