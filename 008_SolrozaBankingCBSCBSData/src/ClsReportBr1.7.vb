@@ -96,7 +96,7 @@ Partial Public Class ClsReportBr1
                 "  (Select Sum(D.c25)   from vaulttransactions D where D.vaultcode=b.vaultcode and (d.optionid =1    ) and d.authorised=1 and (" & _
                 GetIsNullForSQL() & "(d.status,0)=0 or   " & GetIsNullForSQL() & "(d.status,0)=5)   and d.branchcode =m.branchcode   and d.Trndate = '" & GetDateStringForSQL(mWorkingDate, False) & "') as cr25, " & _
                 "  (Select Sum(D.c10000) from vaulttransactions D where D.vaultcode=b.vaultcode and   (d.optionid =2 ) and d.authorised=1 and   (" & _
-                GetIsNullForSQL() & "(d.status,0)=0 or  " & GetIsNullForSQL() & "(d.status,0)=5)   and d.vaultcode =b.vaultcode   and d.Trndate = '" & GetDateStringForSQL(mWorkingDate, False) & "') as dr10000, " & _
+                GetIsNullForSQL() & "(d.status,0)=0 or  " & GetIsNullForSQL() & "(d.status,0)=5)   and d.branchcode =m.branchcode   and d.Trndate = '" & GetDateStringForSQL(mWorkingDate, False) & "') as dr10000, " & _
                 " (Select Sum(D.c5000) from vaulttransactions D   where D.vaultcode=b.vaultcode and (d.optionid =2   ) and d.authorised=1 and (" & _
                 GetIsNullForSQL() & "(d.status,0)=0 or " & GetIsNullForSQL() & "(d.status,0)=5)   and d.branchcode =m.branchcode   and d.Trndate = '" & GetDateStringForSQL(mWorkingDate, False) & "') as dr5000, " & _
                 "  (Select Sum(D.c2000)   from vaulttransactions D where D.vaultcode=b.vaultcode and (d.optionid =2    ) and d.authorised=1 and (" & _
