@@ -97,10 +97,10 @@ Partial Public Class ClsReport1
                                " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 2 and 3 then 2   " + _
                                " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 1 and 2 then 1  else 0 end  " + _
                                " end as NewGroupSlab,  " + _
-                               " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),'YYYY'),0) as Diffyear," + _
+                               " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) as Diffyear," + _
                                " case when TO_CHAR(TO_DATE(RenewalDate),'MM') < 4 then  " + _
-                               " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) else " + _
-                               " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 " + _
+                               " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) else " + _
+                               " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 " + _
                                " end as NewDiffyear, " + _
                                " tab.* from (select at.Code,at.AlphaCode,at.AccountName,am.InsuranceChg,am.UnrecoverCharg,am.InterestInd7 , am.PenalInterestInd7," + _
                     "a.acno,c.name,c.MemberNo as MemberNo, c.resaddress1,c.resaddress2,c.resaddress3,c.rescity, " + _
@@ -301,26 +301,26 @@ Partial Public Class ClsReport1
                     ' Here limits are joined row by row, so an account with two limits appears
                     ' twice, each with its own Amount, DrawingPower and RenewalDate.
                     tmpSQL = "select * from (select " + _
-                             "       case when NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) >  60 then 6" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 37 and 60 then  3" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 25 and 36 then  2" + _
-                             " when   NVL(MONTHS_BETWEEN(TO_DATE(RenewalDate),TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "')),0) between 13 and 24 then  1" + _
+                             "       case when NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) >  60 then 6" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 37 and 60 then  3" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 25 and 36 then  2" + _
+                             " when   NVL(MONTHS_BETWEEN(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),TO_DATE(RenewalDate)),0) between 13 and 24 then  1" + _
                              " else 0 end as GroupSlab, " + _
                              " Case when TO_CHAR(TO_DATE(RenewalDate),'MM') < 4 then " + _
-                             "  case when NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1  > 5 then 6   " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 3 and 5 then 3 " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 2 and 3 then 2  " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 between 1 and 2 then 1  else 0 end  " + _
+                             "  case when NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1  > 5 then 6   " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 3 and 5 then 3 " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 2 and 3 then 2  " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 between 1 and 2 then 1  else 0 end  " + _
                               " else " + _
-                              " case when NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) > 5 then 6   " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 3 and 5 then 3  " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 2 and 3 then 2   " + _
-                              " When NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) between 1 and 2 then 1  else 0 end  " + _
+                              " case when NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) > 5 then 6   " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 3 and 5 then 3  " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 2 and 3 then 2   " + _
+                              " When NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) between 1 and 2 then 1  else 0 end  " + _
                               " end as NewGroupSlab,  " + _
                               " case when TO_CHAR(TO_DATE(RenewalDate),'MM') < 4 then  " + _
-                               " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) else " + _
-                               " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY'),0) - 1 end as NewDiffyear, " + _
-                           " NVL(TO_CHAR(TO_DATE(RenewalDate),'YYYY')- TO_CHAR(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),'YYYY'),0)  Diffyear,at.Code,at.AlphaCode,at.AccountName," + _
+                               " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) else " + _
+                               " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(mDate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0) - 1 end as NewDiffyear, " + _
+                           " NVL(TO_CHAR(TO_DATE('" & GetDateStringForSQL(vAsondate, False) & "'),'YYYY')- TO_CHAR(TO_DATE(RenewalDate),'YYYY'),0)  Diffyear,at.Code,at.AlphaCode,at.AccountName," + _
                            " am.InsuranceChg,am.UnrecoverCharg,am.InterestInd7 , am.PenalInterestInd7,a.acno,c.name,c.MemberNo as MemberNo," + _
                            "c.resaddress1,c.resaddress2,c.resaddress3,c.rescity, " + _
                            " c.respin,c.resphone1,c.resphone2,"
