@@ -160,7 +160,7 @@ Partial Public Class ClsReport2
                         ctx.Text = gStrRepHeader
 
                         ctx = objReport.m_Report.ReportDefinition.ReportObjects.Item("CurrentDateTime")
-                        ctx.Text = "Date :" & Today.ToString("dd/MM/yyyy-HH:mm")
+                        ctx.Text = "Date :" & Now.ToString("dd/MM/yyyy-HH:mm")
 
                         ctx = objReport.m_Report.ReportDefinition.ReportObjects.Item("text7")
                         ctx.Text = "User ID : " & UserId & "/" & TerminalId
@@ -297,7 +297,7 @@ Partial Public Class ClsReport2
                             ctx.Text = gStrRepHeader
 
                             ctx = objReport.m_Report.ReportDefinition.ReportObjects.Item("CurrentDateTime")
-                            ctx.Text = "System Date : " & Today.ToString("dd/MM/yyyy-HH:mm")
+                            ctx.Text = "System Date : " & Now.ToString("dd/MM/yyyy-HH:mm")
 
                             ctx = objReport.m_Report.ReportDefinition.ReportObjects.Item("text40")
                             ctx.Text = "User ID : " & UserId & "/" & TerminalId
