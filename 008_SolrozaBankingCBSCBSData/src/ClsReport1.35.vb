@@ -89,7 +89,7 @@ Partial Public Class ClsReport1
                 Try
                     CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtBank"), TextObject).Text = gStrRepHeader
                     CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtRepTitle"), TextObject).Text = "INSPECTION REGISTER (Full Details), Inspection Date Between " & mStartDate.ToString("dd/MM/yyyy") & " and " & mEndDate.ToString("dd/MM/yyyy") & " , As On " & mWorkingDate.ToString("dd/MM/yyyy")
-                    CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("hh:mm")
+                    CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                     CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtuserid"), TextObject).Text = "User Id : " & UserID & " / " & TerminalId
                 Catch ex As Exception
                 End Try
@@ -199,7 +199,7 @@ Partial Public Class ClsReport1
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtBank"), TextObject).Text = gStrRepHeader
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtRepTitle"), TextObject).Text = "CUSTOMER SECURITY REGISTER (Security Wise) for Customer " & mlngStartCustomerNo & " To " & mlngEndCustomerNo & ", As On " & mWorkingDate.ToString("dd/MM/yyyy")
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("text17"), TextObject).Text = "Security Type"
-                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("hh:mm")
+                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtuserid"), TextObject).Text = "User Id : " & UserID & " / " & TerminalId
                     Catch ex As Exception
 
@@ -323,7 +323,7 @@ Partial Public Class ClsReport1
                         ' the start of the method.
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("Field25"), TextObject).Text = lstrMainHeaderText
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtBank"), TextObject).Text = lstrHeader
-                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("hh:mm")
+                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtuserid"), TextObject).Text = lstrUserId
                     Catch ex As Exception
 
@@ -341,7 +341,7 @@ Partial Public Class ClsReport1
                     Try
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("Field25"), TextObject).Text = lstrMainHeaderText
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtBank"), TextObject).Text = lstrHeader
-                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("hh:mm")
+                        CType(rptDoc.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("txtSystemDate"), TextObject).Text = "System Date : " & Now.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                         CType(rptDoc.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtuserid"), TextObject).Text = lstrUserId
                     Catch ex As Exception
 
