@@ -290,6 +290,8 @@ Partial Public Class bDailyTransactions
             dclsDailyTrans = Nothing
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteTransferBatch", g_modName)
+        Finally
+            blnDelFromTrfBatch = False
         End Try
     End Function
 
