@@ -212,6 +212,11 @@ Partial Public Class bDailyTransactions
                            .LastDisbDate = DBNull.Value
                         End If
                         blnRet = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
+                        If Not blnRet Then
+                           DeleteLoanTransaction = False
+                           ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0417")
+                           GoTo CleanUp
+                        End If
                         blnRet = CBool(ReverseDisbEffectsInSchd(CLng(AcNo), Amount))
                      End If
                   End With
@@ -277,9 +282,9 @@ CleanUp:
                      End If
                   End If
                End If
-               ' The deposit master is saved whichever RD branch was taken, and its result
-               ' becomes the return value.
-               DeleteRDTransactions = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
+               ' When no pending or authorised records refused it, the deposit master is saved
+               ' and its result becomes the return value.
+               If intPendingCount = 0 And intAuthCount = 0 Then DeleteRDTransactions = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End With
          Else
             DeleteRDTransactions = False
