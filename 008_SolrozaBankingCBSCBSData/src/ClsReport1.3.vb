@@ -38,10 +38,11 @@ Partial Public Class ClsReport1
                 dttable = OpenDataTable(THeader, "", True)
                 AddToLog("getremark", THeader)
                 ' An empty result returns Nothing with blnData False, so callers must test blnData
-                ' before showing the report. If GetReport fails, blnData is never assigned and the
-                ' report object is still returned.
+                ' before showing the report. If GetReport fails, Nothing is returned with blnData
+                ' False.
                 If dttable.Rows.Count <= 0 Then
                     blnData = False
+                    objRep.m_Report.Close()
                     getremark = Nothing
                     Exit Function
                 Else
@@ -61,6 +62,9 @@ Partial Public Class ClsReport1
                     End Try
                     blnData = True
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
             getremark = objRep.m_Report
         Catch ex As Exception
@@ -107,6 +111,9 @@ Partial Public Class ClsReport1
                     ' A non-empty result always returns the loaded report with blnData True.
                     blnData = True
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
             GetCustomerPartnerList = objRep.m_Report
         Catch ex As Exception
@@ -289,7 +296,7 @@ Partial Public Class ClsReport1
                       & " and b.acno = ac.acno " _
                       & " and a.operator = u1.code and a.supervisor = u2.code" _
                       & " and at.code=ac.actype and at.CurrencyCode=ac.CurrencyCode " _
-                      & "  and ac.acno between " & Val(mstartIndicat) & " and " & Val(mEndIndicat) _
+                      & "  and ac.acno between " & Val(mstartIndicat) & " and " & Val(mEndIndicat) & StrCond _
                       & " union all select distinct at.alphacode  as alpha,b.acno as acno, a.code as custcode,category.descr as category,occupation.descr as occupation, " _
                               & " country.descr as nation,incometax.descr as it,classification.descr as class,a.code,a.branchcode,a.title,a.name,a.birthdate,a.sex, " _
                               & " a.resaddress1,a.resaddress2,a.resaddress3,a.rescity,a.respin,a.resphone1,a.resphone2, " _
