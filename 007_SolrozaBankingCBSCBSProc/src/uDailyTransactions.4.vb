@@ -151,8 +151,6 @@ Partial Public Class uDailyTransactions
 
                     lngOperator = mvarOperator
 
-                    intBaseType = Me.gBaseType(mvarAcNo)
-
                     strCurr = gAcCurrency(mvarAcNo)
 
                     mvarCurrencyCode = strCurr
@@ -161,8 +159,6 @@ Partial Public Class uDailyTransactions
 
                 End If
             Else
-
-                intBaseType = Me.gBaseType(mvarAcNo)
 
                 ' On update, the stored amount (0 when null) is kept in OldTrnAmount; on
                 ' insert it is 0.
