@@ -283,8 +283,6 @@ Partial Public Class bDailyTransactions
                     End If
                 Next
 
-                blnDelFromTrfBatch = False '(V2.0.0)
-
                 Return blnResult
             End If
             dclsDailyTrans = Nothing

@@ -372,7 +372,6 @@ Partial Public Class uDailyTransactions
                         Exit Function
                     End If
                 Next
-                blnDelFromTrfBatch = False
                 Exit Function
             End If
 
@@ -476,7 +475,6 @@ Partial Public Class uDailyTransactions
             If GetBankNature() = 10 And iSpecialProdId = 1060 Then
                 dbDelObj.updateCFATransactionForDelete(pTrnDate, iBranchCode, iBankNature)
             End If
-            blnDelFromTrfBatch = False
             dbDelObj = Nothing
 
         Catch ex As Exception
