@@ -93,19 +93,15 @@ Partial Public Class ClsReport2
                         If I1 = 1 Then
                             a = mLimitDueDates(I1).ToString
                         Else
-                            If Not I1 = 1 Then
-                                If Not IsNothing(mLimitDueDates(I1)) Then
-                                    ' Starting the day after the previous cut-off keeps bands from
-                                    ' overlapping. BETWEEN is inclusive, so a due row falls in at
-                                    ' most one band.
-                                    Dim ddd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
-                                    a = ddd.ToString
-                                End If
+                            If Not IsNothing(mLimitDueDates(I1)) Then
+                                ' Starting the day after the previous cut-off keeps bands from
+                                ' overlapping. BETWEEN is inclusive, so a due row falls in at
+                                ' most one band.
+                                Dim ddd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
+                                a = ddd.ToString
                             End If
-                            If I1 <> 15 Then
-                                If Not IsNothing(mLimitDueDates(I1)) Then
-                                    sdates = mLimitDueDates(I1).ToString
-                                End If
+                            If Not IsNothing(mLimitDueDates(I1)) Then
+                                sdates = mLimitDueDates(I1).ToString
                             End If
 
                             If Not a Is Nothing And sdates Is Nothing And I1 <> 1 Then Exit For
