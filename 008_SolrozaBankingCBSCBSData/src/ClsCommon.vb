@@ -211,9 +211,9 @@ Public MustInherit Class clsCommon
                 mSqlStr = mSqlStr & " ORDER BY M.Acno"
 
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
-                ' The Oracle text builds the table with CREATE TABLE AS and uses nvl, so null
-                ' amounts are already 0 when read.
-                mSqlStr = "create table " & processName & " as  SELECT m.Acno,m.customernumber as custno,m.Actype,m.currencycode,m.Name,m.Ledger,b.clearbalance as rbal,nvl(b.pendingclg,0) as pclg," & _
+                ' The Oracle text builds the table with CREATE TABLE AS when a table is wanted,
+                ' and uses nvl, so null amounts are already 0 when read.
+                mSqlStr = " SELECT m.Acno,m.customernumber as custno,m.Actype,m.currencycode,m.Name,m.Ledger,b.clearbalance as rbal,nvl(b.pendingclg,0) as pclg," & _
                     "nvl(b.InterestInd7,0) + nvl(b.PenalInterestInd7,0) as unDebitInt, " & _
                     " (select rate1 from (select rate1,startingdate,endingdate,acno from intratemaster where '" & GetDateStringForSQL(mWorkingDate, False) & "' between startingdate and endingdate  and ratetype =2 order by startingdate,endingdate desc) where acno = m.acno and rownum <2) as intratedr, " & _
                     " A.BaseType, A.AccountName,A.AlphaCode, nvl(ld.InstalmentAmount,0) as InstalmentAmount,nvl(ld.Principle,0) as Principle,nvl(ld.DuePrinciple,0) as DuePrinciple, " & _
@@ -232,6 +232,8 @@ Public MustInherit Class clsCommon
                     " (SELECT rp.instalmentdate from loanrepaymentsschedule rp where rp.acno=m.acno and rp.serialno=ld.paidinstalment+1) as DueFrom, " & _
                     " nvl(b.clearbalance,0)+nvl(b.pendingclg,0) as Balance,'                                                  ' Remarks ,Ac.Purpose , nvl(a.intgracePeriod,0)  as intgracePeriod ,nvl(b.InterestIndDr,0) as InterestIndDr , " & _
                     " case when b.DrInterestApplDate is null then to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') else b.DrInterestApplDate end  as  DrInterestApplDate "
+
+                If CreateTable Then mSqlStr = "create table " & processName & " as " & mSqlStr
 
                 mSqlStr = mSqlStr & " from accounts m, accountmaster b, loandetails ld, accounttype a, AccountCodes ac " & _
                     " where m.acno = b.acno and m.acno =ld.acno and m.actype = a.code and m.currencycode=a.currencycode and b.acno = ac.acno and  a.basetype =5 and m.authorised =0 and nvl(m.status,0) <>9 and m.acno between " & inpSAcno & " and " & inpEAcno
@@ -258,7 +260,7 @@ Public MustInherit Class clsCommon
                     ExecuteQuery(mSqlStr, True, 180)
                 End If
             Else
-                dtOverdue = OpenDataTable(mSqlStr.Replace("create table " & processName & " as ", ""), processName, True)
+                dtOverdue = OpenDataTable(mSqlStr, processName, True)
             End If
 
             If dtOverdue.Rows.Count > 0 Then
