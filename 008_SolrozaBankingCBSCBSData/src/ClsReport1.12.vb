@@ -430,6 +430,8 @@ Partial Public Class ClsReport1
                         GetOCCRegister = Nothing : Exit Function
                     End If
                 End If
+            Else
+                Return Nothing
             End If
 
             ' Any error from binding, text setting or suppression here is discarded. The
@@ -520,9 +522,6 @@ Partial Public Class ClsReport1
             Catch ex As Exception
             End Try
 
-            If mProgId <> 12301 AndAlso mProgId <> 12312 Then
-                Return Nothing
-            End If
             blndata = True
             GetOCCRegister = objCR.m_Report
             Exit Function
