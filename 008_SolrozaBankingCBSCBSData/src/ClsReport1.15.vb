@@ -278,35 +278,31 @@ Partial Public Class ClsReport1
                 If ObjReportCall.GetReport(CInt(IIf(mLimitType = 2, EnumClass.ReportId.rptBusinessGuarantorLmtRpt, EnumClass.ReportId.LimitRegister)), EnumClass.RptFileTypeEnum.CrystalReport, True) = True Then
                     ' Any failure while binding the data tables or setting header text is
                     ' passed on to the outer handler, and no report is returned.
-                    Try
-                        With ObjReportCall.m_Report
-                            .Database.Tables(0).SetDataSource(tblLimitDetail)
-                            ' The layout must contain a subreport named rptSubReport and the named
-                            ' text objects set below. A missing name raises inside this block, and
-                            ' that exception is passed on.
-                            .Subreports("rptSubReport").Database.Tables(0).SetDataSource(tblLimitDetail2)
+                    With ObjReportCall.m_Report
+                        .Database.Tables(0).SetDataSource(tblLimitDetail)
+                        ' The layout must contain a subreport named rptSubReport and the named
+                        ' text objects set below. A missing name raises inside this block, and
+                        ' that exception is passed on.
+                        .Subreports("rptSubReport").Database.Tables(0).SetDataSource(tblLimitDetail2)
 
-                            CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("BankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-                            ' The title uses the working date, not today. Month names follow the
-                            ' current culture.
-                            CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("ReportTtl"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Limit Register As On Date " & mWorkingDate.ToString("dd/MMM/yyyy")
-                            CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).ReportObjects.Item("ReportOption"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strLimitDetails
-                            ' The options section is suppressed when no filter text was built, so
-                            ' no empty line prints.
-                            If CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).ReportObjects.Item("ReportOption"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "" Then
-                                .ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).SectionFormat.EnableSuppress = True
-                            Else
-                                .ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).SectionFormat.EnableSuppress = False
-                            End If
-                            ' The footer shows the machine's clock at build time, which can differ
-                            ' from mWorkingDate.
-                            CType(.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("SystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & Today.ToString("dd/MMM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
-                            CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("UserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
+                        CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("BankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
+                        ' The title uses the working date, not today. Month names follow the
+                        ' current culture.
+                        CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("ReportTtl"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Limit Register As On Date " & mWorkingDate.ToString("dd/MMM/yyyy")
+                        CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).ReportObjects.Item("ReportOption"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strLimitDetails
+                        ' The options section is suppressed when no filter text was built, so
+                        ' no empty line prints.
+                        If CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).ReportObjects.Item("ReportOption"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "" Then
+                            .ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).SectionFormat.EnableSuppress = True
+                        Else
+                            .ReportDefinition.Areas.Item("PageHeaderArea1").Sections(2).SectionFormat.EnableSuppress = False
+                        End If
+                        ' The footer shows the machine's clock at build time, which can differ
+                        ' from mWorkingDate.
+                        CType(.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects.Item("SystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & Today.ToString("dd/MMM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
+                        CType(.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(1).ReportObjects.Item("UserId"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
 
-                        End With
-                    Catch excp As Exception
-                        Throw
-                    End Try
+                    End With
                     blndata = True
                 Else
                     blndata = False
@@ -318,7 +314,7 @@ Partial Public Class ClsReport1
                 Return Nothing
             End If
         Catch exp As Exception
-            ' Errors, including those passed on by the inner block, are passed to LANVOVEXError with the method and
+            ' Errors, including those from binding the report, are passed to LANVOVEXError with the method and
             ' module names, and its result is thrown.
             Throw LANVOVEXError(exp, "getLimitRegister", g_modName, True)
         End Try
