@@ -219,27 +219,13 @@ Partial Public Class ClsReport1
                     End If
 
 
-                    Dim mStartDate1 As Date
-                    Dim mEndDate1 As Date
-                    Dim monthnumber As Short
-                    monthnumber = 1
-
-                    mStartDate1 = mStartDate
                     Try
                         rwNew.Item("FromTrnDate") = mStartDate
                     Catch excp As Exception
                     End Try
-                    Try
-                        mEndDate1 = mEndDate
-                    Catch excp As Exception
-                    End Try
 
                     Try
-                        If monthnumber = tMonth Then
-                            rwNew.Item("ToTrnDate") = mEndDate
-                        Else
-                            rwNew.Item("ToTrnDate") = mEndDate1
-                        End If
+                        rwNew.Item("ToTrnDate") = mEndDate
                     Catch excp As Exception
                     End Try
             
@@ -247,17 +233,8 @@ Partial Public Class ClsReport1
 
                     rwNew.Item("OpeningBal") = IIf(IsDBNull(dr("opBal")), 0, dr("opBal"))
 
-                    If monthnumber = 1 Then
-                        rwNew.Item("FixedOpBal") = IIf(IsDBNull(rwNew.Item("OpeningBal")), 0, rwNew.Item("OpeningBal"))
-                        OpeningBal = rwNew.Item("FixedOpBal")
-                    Else
-                        rwNew.Item("FixedOpBal") = OpeningBal
-                    End If
-                    mStartDate1 = mStartDate
-                    mEndDate1 = mEndDate
-                    If monthnumber = tMonth Then
-                        mEndDate1 = mEndDate
-                    End If
+                    rwNew.Item("FixedOpBal") = IIf(IsDBNull(rwNew.Item("OpeningBal")), 0, rwNew.Item("OpeningBal"))
+                    OpeningBal = rwNew.Item("FixedOpBal")
                     CrTotalTurnOver = 0
                     crmaxTrnOver = 0
                     CrMinTrnOver = 0
