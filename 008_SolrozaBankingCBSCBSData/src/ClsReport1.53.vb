@@ -18,15 +18,12 @@ Partial Public Class ClsReport1
         Dim drVar As System.Data.DataRow
         Dim is_in_cr, is_in_dr, is_out_cr, is_out_dr, net_turnover_out_cr_minus, net_turnover_out_dr_minus, crturvch, drturvch As Decimal
         Dim fixedopbal, opbal As Decimal
-        Dim dtFrom, dtTo As Date
         Dim StartDate As Date
-        Dim EndDDate As Date
         Dim intNoofMonths As Short
-        Dim intmonthCount, IntCountDr, IntCountcr As Short
+        Dim IntCountDr, IntCountcr As Short
 
         Try
             blnDataFound = False
-            intmonthCount = 1
             ' Counts calendar months inclusively, e.g. 15 Jan to 3 Mar gives a DateDiff of 2, plus
             ' 1 makes 3.
             intNoofMonths = DateDiff(Microsoft.VisualBasic.DateInterval.Month, mStartDate, mEndDate) + 1
@@ -130,22 +127,12 @@ Partial Public Class ClsReport1
                         dr("Limit") = drVar("Limit")
                     End If
 
-                    dtFrom = mStartDate
                     Try
                         dr("FromTrnDate") = mStartDate
                     Catch ex1 As Exception
                     End Try
                     Try
-                        dtTo = mEndDate
-                    Catch ex2 As Exception
-                        'Do nothing
-                    End Try
-                    Try
-                        If intmonthCount = intNoofMonths Then
-                            dr("ToTrnDate") = mEndDate
-                        Else
-                            dr("ToTrnDate") = dtTo
-                        End If
+                        dr("ToTrnDate") = mEndDate
                     Catch ex3 As Exception
                         'Do nothing
                     End Try
@@ -153,21 +140,11 @@ Partial Public Class ClsReport1
                     ''************
                     opbal = 0
                     dr("OpeningBal") = drVar("OpeningBal")
-                    If intmonthCount = 1 Then
-                        dr("FixedOpBal") = IIf(IsDBNull(dr("OpeningBal")), 0, dr("OpeningBal"))
-                        fixedopbal = dr("FixedOpBal")
-                    Else
-                        dr("FixedOpBal") = fixedopbal
-                    End If
+                    dr("FixedOpBal") = IIf(IsDBNull(dr("OpeningBal")), 0, dr("OpeningBal"))
+                    fixedopbal = dr("FixedOpBal")
                     StartDate = mStartDate
-                    EndDDate = mEndDate
-                    If intmonthCount = intNoofMonths Then
-                        EndDDate = mEndDate
-                    End If
-                    is_in_cr = 0
                     is_in_dr = 0
                     is_out_cr = 0
-                    is_out_dr = 0
                     net_turnover_out_cr_minus = 0
                     net_turnover_out_dr_minus = 0
                     crturvch = 0
