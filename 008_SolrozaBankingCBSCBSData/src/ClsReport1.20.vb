@@ -53,16 +53,14 @@ Partial Public Class ClsReport1
                         mAmtVoucher += IIf(IsDBNull(Dt1.Rows(1)(0)) = True, 0, Dt1.Rows(1)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
                         mAmtToAmt += IIf(IsDBNull(Dt1.Rows(1)(1)) = True, 0, Dt1.Rows(1)(1))
-                        SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
 
                     Else
                         ' An aggregate query without GROUP BY returns one row even when nothing
                         ' matches, with count 0 and the IsNull wrappers giving 0 amounts.
                         mAmtVoucher = IIf(IsDBNull(Dt1.Rows(0)(0)) = True, 0, Dt1.Rows(0)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
                     End If
+                    SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
                 Case 2
                     If mEndDate = mWorkingDate Then
                         ' Same shape as case 1, but with crdr 1 to 3 and logged as the Cr query.
@@ -83,13 +81,11 @@ Partial Public Class ClsReport1
                         mAmtVoucher += IIf(IsDBNull(Dt1.Rows(1)(0)) = True, 0, Dt1.Rows(1)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
                         mAmtToAmt += IIf(IsDBNull(Dt1.Rows(1)(1)) = True, 0, Dt1.Rows(1)(1))
-                        SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
                     Else
                         mAmtVoucher = IIf(IsDBNull(Dt1.Rows(0)(0)) = True, 0, Dt1.Rows(0)(0))
                         mAmtToAmt = IIf(IsDBNull(Dt1.Rows(0)(1)) = True, 0, Dt1.Rows(0)(1))
-                        mAmtMin = IIf(IsDBNull(Dt1.Rows(0)(3)) = True, 0, Dt1.Rows(0)(3))
-                        mAmtMax = IIf(IsDBNull(Dt1.Rows(0)(2)) = True, 0, Dt1.Rows(0)(2))
                     End If
+                    SetMinMaxFromRows(Dt1, mAmtMin, mAmtMax)
             End Select
 
             GetAccountStatisticsNew = True
