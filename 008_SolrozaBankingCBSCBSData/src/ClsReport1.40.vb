@@ -118,11 +118,10 @@ Partial Public Class ClsReport1
                         ' Whole periods times the instalment. Example: 90 days at frequency 30 and
                         ' an instalment of 500 gives 3 × 500 = 1500, capped at an overdue of 400.
                         dr("cdemand") = Int(DateDiff(DateInterval.Day, varStDate, varEnDate) / dr("InstFreq")) * dr("installmentamount")
-                        If dr("cdemand") > dr("overdue") Then dr("cdemand") = dr("overdue")
                     Else
                         dr("cdemand") = dr("installmentamount")
-                        If dr("cdemand") > dr("overdue") Then dr("cdemand") = dr("overdue")
                     End If
+                    If dr("cdemand") > dr("overdue") Then dr("cdemand") = dr("overdue")
                 Else
                     dr("cdemand") = 0
                 End If
