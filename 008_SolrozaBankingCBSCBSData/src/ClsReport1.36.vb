@@ -236,16 +236,14 @@ Partial Public Class ClsReport1
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
 						CType(.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSystemDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "   " & TimeOfDay.ToString("HH:mm")
 						CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & UserID & " / " & TerminalId
-						' Both titles are tested in turn; with both flags True the title names
-						' neither state. With both False the title is not set here.
+						' With both flags True the title names neither state. With both False the
+						' title is not set here.
 						If mintreport = 1 Then
-							If mblnReceived = True Then
-								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us and Received " & strRepHeader
-							End If
-							If mblnUnReceived = False Then
-							ElseIf mblnReceived = True Then
+							If mblnReceived = True AndAlso mblnUnReceived = True Then
 								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us " & strRepHeader
-							Else
+							ElseIf mblnReceived = True Then
+								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us and Received " & strRepHeader
+							ElseIf mblnUnReceived = True Then
 								CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Bills/Cheque Sent By us But Not Received " & strRepHeader
 							End If
 						Else
