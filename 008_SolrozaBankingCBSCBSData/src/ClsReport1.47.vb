@@ -217,13 +217,6 @@ Partial Public Class ClsReport1
                   " left outer join lien le on am.acno = le.acno and nvl(le.indicator,0) <> 9  " + _
                   " left outer join customer cs on cs.code = s.CustNo  " + _
                   " left outer join IntRateMaster i on am.acno = i.acno  And i.ratetype = 2  and '" & GetDateStringForSQL(mAsOnDateForMC, False) & "' between i.startingdate and i.endingdate "
-
-                    If blnIsForGB Then
-                        tmpSQL &= " inner join Branchmaster bm on am.branchcode = bm.code "
-                        tmpSQL &= " inner join accountcodes ac on am.acno = ac.acno "
-                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("industry", mCurrentLang) & "  ON ac.industry = industry.code "
-                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("Sector", mCurrentLang) & "  ON ac.prioritysector = sector.code "
-                    End If
                 Else
                     ' The SQL Server form reads z, the limit subqueries and the rate join at
                     ' mAsOnDateForMC.
@@ -239,15 +232,14 @@ Partial Public Class ClsReport1
                   " left outer join lien le on am.acno = le.acno and isnull(le.indicator,0) <> 9  " + _
                   " left outer join customer cs on cs.code = s.CustNo  " + _
                   " left outer join IntRateMaster i on am.acno = i.acno  And i.ratetype = 2  and '" & GetDateStringForSQL(mAsOnDateForMC, False) & "' between i.startingdate and i.endingdate "
-
-                    ' The branch, code, industry and sector joins feed the extra columns selected
-                    ' for the blnIsForGB layout.
-                    If blnIsForGB Then
-                        tmpSQL &= " inner join Branchmaster bm on am.branchcode = bm.code "
-                        tmpSQL &= " inner join accountcodes ac on am.acno = ac.acno "
-                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("industry", mCurrentLang) & "  ON ac.industry = industry.code "
-                        tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("Sector", mCurrentLang) & "  ON ac.prioritysector = sector.code "
-                    End If
+                End If
+                ' The branch, code, industry and sector joins feed the extra columns selected
+                ' for the blnIsForGB layout.
+                If blnIsForGB Then
+                    tmpSQL &= " inner join Branchmaster bm on am.branchcode = bm.code "
+                    tmpSQL &= " inner join accountcodes ac on am.acno = ac.acno "
+                    tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("industry", mCurrentLang) & "  ON ac.industry = industry.code "
+                    tmpSQL &= " LEFT OUTER JOIN " & GetSubQueryForLang("Sector", mCurrentLang) & "  ON ac.prioritysector = sector.code "
                 End If
                 ' This keeps accounts that are open, or closed on or after the as-on date, that
                 ' were opened by then and carry a debit balance.
