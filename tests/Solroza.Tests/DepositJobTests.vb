@@ -220,13 +220,8 @@ Public Class DepositJobTests
         GovernmentJobTests.Transfer(Br, FundsHead, sb, 20000D, "J16 FUNDS")
         Dim fds As New List(Of Double)
         For Each d In {New With {.Amount = 10000D, .Opened = WorkingDate}, New With {.Amount = 5000D, .Opened = WorkingDate.AddMonths(-7)}}
-            Dim fd As Double = OpenAccountAt(Br, "KIRAN DAS", 20, cust, Checker(), True)
-            Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = d.Amount, .DepositDate = d.Opened,
-                .DateOfDeposit = d.Opened, .ProvisionDate = d.Opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
-                .InterestRate = 7.5D, .MaturityDate = d.Opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = d.Amount * 1.075D}
-            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             Dim sbBefore As Decimal = Balance(sb)
-            OpenByTransfer(sb, fd, d.Amount)
+            Dim fd As Double = OpenFd("KIRAN DAS", cust, sb, d.Amount, d.Opened)
             Assert.Equal(sbBefore - d.Amount, Balance(sb))
             ' A term deposit's balance is its deposit row (the code sums DepositAmount for base type 6).
             Dim back As New bDepositMaster
@@ -300,13 +295,7 @@ Public Class DepositJobTests
         Dim cust As Integer = NewCustomer(Br, "ASHA ROY")
         Dim sb As Double = OpenAccountAt(Br, "ASHA ROY", 10, cust, Checker(), True)
         GovernmentJobTests.Transfer(Br, FundsHead, sb, 5000D, "J16 FUNDS")
-        Dim opened As Date = WorkingDate.AddMonths(-7)
-        Dim fd As Double = OpenAccountAt(Br, "ASHA ROY", 20, cust, Checker(), True)
-        Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = 5000D, .DepositDate = opened,
-            .DateOfDeposit = opened, .ProvisionDate = opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
-            .InterestRate = 7.5D, .MaturityDate = opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = 5375D}
-        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        OpenByTransfer(sb, fd, 5000D)
+        Dim fd As Double = OpenFd("ASHA ROY", cust, sb, 5000D, WorkingDate.AddMonths(-7))
         Try
             For Each monthEnd In {#10/31/2026#, #11/30/2026#}
                 Dim payable As Decimal = Balance(PayableHead, True), paid As Decimal = Balance(PaidHead, True)
@@ -324,6 +313,16 @@ Public Class DepositJobTests
             Assert.True(done.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         End Try
     End Sub
+
+    Private Shared Function OpenFd(ByVal name As String, ByVal cust As Integer, ByVal sb As Double, ByVal amount As Decimal, ByVal opened As Date) As Double
+        Dim fd As Double = OpenAccountAt(Br, name, 20, cust, Checker(), True)
+        Dim dm As New bDepositMaster With {.BranchCode = Br, .Acno = fd, .Scheme = 20, .DepositAmount = amount, .DepositDate = opened,
+            .DateOfDeposit = opened, .ProvisionDate = opened, .PeriodMonth = 12, .InterestPattern = Pattern, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+            .InterestRate = 7.5D, .MaturityDate = opened.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = amount * 1.075D}
+        Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        OpenByTransfer(sb, fd, amount)
+        Return fd
+    End Function
 
     ' Dr SB / Cr the FD's deposit 1 (a term deposit transfer voucher) as one transfer scroll, passed.
     Private Shared Sub OpenByTransfer(ByVal sb As Double, ByVal fd As Double, ByVal amount As Decimal)
