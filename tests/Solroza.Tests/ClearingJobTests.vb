@@ -122,15 +122,16 @@ Public Class ClearingJobTests
         Dim acno As Double = OpenSb("RITA DAS", checker)
         Dim own As bClearingTransactions = Cheque(acno, 101, 800D, 602)
         own.OperatorID = checker
+        Dim other As bClearingTransactions = Cheque(acno, 101, 700D, 601)
         Dim list As String = ""
-        For Each chq As bClearingTransactions In {Cheque(acno, 101, 700D, 601), own}
+        For Each chq As bClearingTransactions In {other, own}
             Assert.True(chq.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), chq.ErrorStr)
             list &= "1001^" & chq.TrnAuto & "^12/14/2026|"
         Next
         Dim batch As New bClearingTransactions With {.Supervisor = checker, .AuthorisationNode = 3}
         Assert.False(batch.PassTrnGlobally(EnumClass.TransactionPassRejectEnum.Pass, list))
         Dim first As New bClearingTransactions
-        Assert.True(first.GetRecord(CInt(list.Split("^"c)(1)), WorkingDate, 1001))
+        Assert.True(first.GetRecord(other.TrnAuto, WorkingDate, 1001))
         Assert.Equal(1S, first.Authorised)
     End Sub
 
