@@ -198,10 +198,6 @@ Partial Public Class bClearingTransactions
         Dim objBnkPara As bBankParameters
         Dim objBranch As bBranchMaster
         Dim objCity As bCities
-        Dim blnIsSucceed As Boolean = True
-        ' This starts True, so a run in which every count is zero returns True. Otherwise the
-        ' result is False when any voucher insert fails.
-        Dim blnAllDone As Boolean = True
         Dim intCnt As Short
 
 
@@ -277,14 +273,14 @@ Partial Public Class bClearingTransactions
 
                                     'METHOD TO INSERT OR UPDATE RECORDS IN DAILY TRANSACTIONS
                                     'FLAG VOUCHER GENERATED FOR PARTICULAR CLEARING TYPE
-                                    blnIsSucceed = .InsertUpdateRecord(DataUpdateEnum.Insert)
-                                    If Not blnIsSucceed Then blnAllDone = False
-                                    If blnIsSucceed = True Then
+                                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
 
                                         strEventMsg = String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0345"), intCnt, vTotClgChg(intCnt), vTotClgAmt(intCnt))
 
                                         RaiseEvent PostCreditEvent(strEventMsg)
 
+                                    Else
+                                        Generate_GL_Voucher = False
                                     End If
                                     strEventMsg = ""
 
@@ -295,8 +291,6 @@ Partial Public Class bClearingTransactions
                     End If
                 Next
             End If
-
-            Generate_GL_Voucher = blnAllDone
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Generate_GL_Voucher", gModuleName)
