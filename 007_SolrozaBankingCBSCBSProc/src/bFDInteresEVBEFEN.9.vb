@@ -198,7 +198,7 @@ BMonth:
             mLoopFromDate = pStDt
 
             ' A MinimumProductDay beyond the start month's length takes that month's last day.
-            If mMinProdDay > 0 Then mLoopFromDate = New Date(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month, Math.Min(CInt(mMinProdDay), Date.DaysInMonth(CDate(mLoopFromDate).Year, CDate(mLoopFromDate).Month)))
+            If mMinProdDay > 0 Then mLoopFromDate = DayOfMonthOrLast(mLoopFromDate.Year, mLoopFromDate.Month, CInt(mMinProdDay))
 
 
             Do While mLoopFromDate <= pEndDt

@@ -119,7 +119,7 @@ Partial Public Class bFDInterest
             ' If the configured day does not exist in pStDt's month, that month's last day is
             ' used, e.g. 30 for 31 in April. Later months come from AddMonths, which clamps the day.
             If lMinProductDay > 0 Then
-                lStartDt = New Date(lStartDt.Year, lStartDt.Month, Math.Min(CInt(lMinProductDay), Date.DaysInMonth(lStartDt.Year, lStartDt.Month)))
+                lStartDt = DayOfMonthOrLast(lStartDt.Year, lStartDt.Month, CInt(lMinProductDay))
             End If
             ' For bank nature 11, each month's minimum balance is capped at the installments due
             ' up to pEndDt. InterestAmount is added when InterestIndicator = 1. The count is taken
@@ -262,7 +262,7 @@ Partial Public Class bFDInterest
                 End If
 
                 If lMinProductDay > 0 Then
-                    lStartDt = New Date(lStartDt.Year, lStartDt.Month, Math.Min(CInt(lMinProductDay), Date.DaysInMonth(lStartDt.Year, lStartDt.Month)))
+                    lStartDt = DayOfMonthOrLast(lStartDt.Year, lStartDt.Month, CInt(lMinProductDay))
                 End If
 
                 ldecCalcInt = 0

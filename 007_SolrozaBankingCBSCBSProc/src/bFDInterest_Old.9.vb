@@ -171,7 +171,7 @@ Partial Public Class bFDInterest_Old
                 ' MinimumProductDay becomes the start day of the monthly periods. If that day does
                 ' not exist in the month of pStDt, the last day of that month is used, for example
                 ' 30 for 31 in April.
-                stdt = New Date(stdt.Year, stdt.Month, Math.Min(CInt(nMinDaysToAllowInterest), Date.DaysInMonth(stdt.Year, stdt.Month)))
+                stdt = DayOfMonthOrLast(stdt.Year, stdt.Month, CInt(nMinDaysToAllowInterest))
             End If
             ' Only co-operative banks cap the monthly balance at the installment dues.
             If GetBankNature() = BankNatureEnum.CoOperativeBank Then
@@ -350,7 +350,7 @@ Partial Public Class bFDInterest_Old
                 End If
 
                 If nMinDaysToAllowInterest > 0 Then
-                    stdt = New Date(stdt.Year, stdt.Month, Math.Min(CInt(nMinDaysToAllowInterest), Date.DaysInMonth(stdt.Year, stdt.Month)))
+                    stdt = DayOfMonthOrLast(stdt.Year, stdt.Month, CInt(nMinDaysToAllowInterest))
                 End If
                 varIntOSAmount = 0.0#
                 Do While stdt <= pEndDt

@@ -473,4 +473,7 @@ Public Module basGen
             NextFreeKey = NextFreeKey + 1
         Loop
     End Function
+    Public Function DayOfMonthOrLast(ByVal y As Integer, ByVal m As Integer, ByVal d As Integer) As Date
+        Return New Date(y, m, Math.Min(d, Date.DaysInMonth(y, m)))
+    End Function
 End Module
