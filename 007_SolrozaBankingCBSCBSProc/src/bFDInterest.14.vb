@@ -171,8 +171,7 @@ Partial Public Class bFDInterest
                     PostForCummPartyApplyNew = False
                 End If
 
-                If PostForCummPartyApplyNew = False Then
-                ElseIf pIsTDSEntry = 1 Then
+                If PostForCummPartyApplyNew AndAlso pIsTDSEntry = 1 Then
                     ' In a bank of nature 11, a tax entry on an account of a base type other than
                     ' 6 gets no counter-entry. Otherwise the tax is also posted on the interest GL
                     ' when that GL differs from the party GL. The result of that insert is not

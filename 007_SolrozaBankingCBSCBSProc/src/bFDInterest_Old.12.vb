@@ -107,8 +107,7 @@ Partial Public Class bFDInterest_Old : Inherits BusinessCommon
                     PostForCummPartyApplyForCloseAc = False
                 End If
 
-                If Not PostForCummPartyApplyForCloseAc Then
-                ElseIf pIsTDSEntry = 1 Then
+                If PostForCummPartyApplyForCloseAc AndAlso pIsTDSEntry = 1 Then
                     ' Tax entry on the interest payable GL, made only when that GL is separate
                     ' from the deposit GL.
                     If Not (vIntPayableGL = lDepositGL) Then
