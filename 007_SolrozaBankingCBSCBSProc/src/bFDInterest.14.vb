@@ -651,9 +651,7 @@ Partial Public Class bFDInterest
                                 .CurrencyRate = 1
                                 .dlyCurrencyAmt = .dlyTrnAmount
                                 .dlyCurrencyRate = 1
-                                If mAcDailytrn.Proc_InsertTrans_SP(mTrn, 0, Nothing) = True Then
-
-                                Else
+                                If Not mAcDailytrn.Proc_InsertTrans_SP(mTrn, 0, Nothing) Then
                                     PostForCummPartyApplyNew = False
                                 End If
                                 ' With a separate interest GL, the deposit account also gets an

@@ -520,8 +520,7 @@ Partial Public Class bFDInterest
                             .CurrencyRate = 1
                             .dlyCurrencyAmt = .dlyTrnAmount
                             .dlyCurrencyRate = 1
-                            If mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing) Then
-                            Else
+                            If Not mITDRL.Proc_InsertTrans_SP(mTransactions, 0, Nothing) Then
                                 PostForCummPartyApplyNewFORDrINTGB = False
                             End If
 

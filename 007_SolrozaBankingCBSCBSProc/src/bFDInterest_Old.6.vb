@@ -437,8 +437,7 @@ Partial Public Class bFDInterest_Old
                     objDailyTran.CrDr = TransactionNatureEnum.Debit
                     objDailyTran.Particulars = Me.objDeposit.Acno & "- Interest distributed on " & Me.objDeposit.DepositAmount & " from Int.Paid A/c " & mInterestAc
                     objDailyTran.TrnProcessType = TransProcessEnum.Posting
-                    If objDailyTran.InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                    Else
+                    If Not objDailyTran.InsertUpdateRecord(DataUpdateEnum.Insert) Then
                         PostForCummPartyApply = False
                     End If
                     ' When the payable account is separate and non-zero, the deposit account is
