@@ -206,9 +206,7 @@ Partial Public Class bFDInterest
                     ' system-generated, pre-authorised entry.
                     .EntryNode = mvarNodeid
                     .AuthorisationNode = mvarNodeid
-                    If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                        PostForCummPaidApplyForTDSCloseAc = True
-                    End If
+                    PostForCummPaidApplyForTDSCloseAc = .InsertUpdateRecord(DataUpdateEnum.Insert)
                 End With
             End If
             objDaily = Nothing
