@@ -474,12 +474,8 @@ Partial Public Class bFDInteresEVBEFEN
                 Next
 
                 '*********************************************************
-                If IsCalledFromDayBeging = True And objAcType.SchemeNature = vcDailyDeposit Then
-                    Return True
-                Else
-                    RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
-                    Return True
-                End If
+                If Not (IsCalledFromDayBeging = True And objAcType.SchemeNature = vcDailyDeposit) Then RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
+                Return True
             End With
 
 

@@ -516,12 +516,8 @@ Partial Public Class bFDInterest
             Next
 
             ' objAcType still holds the last scheme read in the loop, so only that scheme's nature
-            ' decides the early return. The return also skips the completion message.
-            If IsCalledFromDayBeging And objAcType.SchemeNature = vcDailyDeposit Then
-
-                Return True
-            End If
-            RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
+            ' decides whether the completion message is skipped.
+            If Not (IsCalledFromDayBeging And objAcType.SchemeNature = vcDailyDeposit) Then RaiseEvent InfoMsg(GetBusinessMessage(BusinessResource.CommonResource, "Msg0648"))
             Return True
 
         Catch Ex As Exception
