@@ -394,6 +394,7 @@ Partial Public Class bFriTrans
                                 .RecPrinciple = .RecPrinciple + .RecCharges - .DueCharges
                                 .RecCharges = .DueCharges
                             End If
+                            Dim blnNoOverdue As Boolean = objAccounts.AccountMaster.ClearBalance + objAccounts.AccountMaster.PendingClg > 0 Or .DueInstalment = 0
                             n = 0
                             ' This loop runs at most twice. The second pass happens only when
                             ' every instalment has fallen due (DueInstalment >= NumberOfInst) on
@@ -405,7 +406,7 @@ Partial Public Class bFriTrans
                                 ' Overdue is forced to zero when it is negative, when clear
                                 ' balance plus pending clearing is positive, or when no instalment
                                 ' is due yet.
-                                If OD < 0 Or objAccounts.AccountMaster.ClearBalance + objAccounts.AccountMaster.PendingClg > 0 Or .DueInstalment = 0 Then OD = 0
+                                If OD < 0 Or blnNoOverdue Then OD = 0
                                 ' The outstanding amount includes accumulated interest. A negative
                                 ' value means the loan still owes money.
                                 decBalance = objAccounts.AccountMaster.ClearBalance + objAccounts.AccountMaster.PendingClg + objAccounts.AccountMaster.AccumulatedInt
@@ -443,7 +444,7 @@ Partial Public Class bFriTrans
                             ' The value set inside the loop is replaced here by due minus
                             ' recovered, using whatever the loop changed, and floored at zero again.
                             OD = m - overduee
-                            If OD < 0 Or objAccounts.AccountMaster.ClearBalance + objAccounts.AccountMaster.PendingClg > 0 Or .DueInstalment = 0 Then OD = 0
+                            If OD < 0 Or blnNoOverdue Then OD = 0
                             ' With a zero instalment amount, PaidInstalment is left as loaded,
                             ' which avoids dividing by zero.
                             If (.InstalmentAmount <> 0) Then
