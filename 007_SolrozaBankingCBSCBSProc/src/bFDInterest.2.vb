@@ -354,11 +354,12 @@ Partial Public Class bFDInterest
                                         RSTDALLClosedAc = GetAllClosedDepositForTDScalc(objDeposit.Acno, dblTDSRate, , , objDeposit.BranchCode)
                                     End If
 
+                                    Dim intLienBrCode As Integer = IIf(lngLienAcNo = objDeposit.Acno, objDeposit.BranchCode, clsAccount.BranchCode)
                                     ' The amount debited is the tax net of mvarLienCum as left
                                     ' by the earlier posting.
-                                    Call PostForCummPartyApplyNew(lngLienAcNo, dblTDSAmount - mvarLienCum, IIf(lngLienAcNo = objDeposit.Acno, objDeposit.BranchCode, clsAccount.BranchCode), 1, False, False, Nothing, Nothing, False, , , False)
+                                    Call PostForCummPartyApplyNew(lngLienAcNo, dblTDSAmount - mvarLienCum, intLienBrCode, 1, False, False, Nothing, Nothing, False, , , False)
 
-                                    Call PostForCummPaidApply(lngLienAcNo, dblTDSAmount, IIf(lngLienAcNo = objDeposit.Acno, objDeposit.BranchCode, clsAccount.BranchCode), 3, 3, dblTDSRate)
+                                    Call PostForCummPaidApply(lngLienAcNo, dblTDSAmount, intLienBrCode, 3, 3, dblTDSRate)
                                     If objDeposit.YearlyTax <> 0 Then
                                         ' The tax master records the same base the tax was
                                         ' worked on.
