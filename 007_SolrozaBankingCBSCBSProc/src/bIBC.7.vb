@@ -128,28 +128,23 @@ Partial Public Class bibc
 
     Private Function LcCancellationVoucher(ByVal pBranchId As Integer, ByVal pTerminalId As Integer)
         Dim objLcMasterData As New dIBC
-        Dim mErrorStr As String = ""
         Try
             ' A validate-only pass runs first (mOnlyValidate True), so both legs are checked
             ' by IsValid before the LC master is touched. Only after
             ' UpdateLCRemAmountForCancellation succeeds are the same two legs inserted.
-            ' Messages from either pass collect in mErrorStr and are added to ErrorStr when
-            ' a pass fails.
+            ' A pass that fails appends its messages to ErrorStr.
             Dim pRemarks As String = "Lc Reversal Voucher Against Bill Cancellation For Bill Type :" & ibctypeName & " Bill No : " & billnumber & " Bill Year : " & ibcyear
             'Generating Reversal Voucher
-            If CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), True, Supervisor, pTerminalId, mErrorStr) Then
+            If CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), True, Supervisor, pTerminalId, ErrorStr) Then
                 'updating LcMaster Table For Total,Rem And Line Amt
                 If Not objLcMasterData.UpdateLCRemAmountForCancellation(LcNo, billamount) Then
                     Return False
                 End If
                 'Reversal Validation Completed
-                If CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, mErrorStr) Then
-                Else
-                    ErrorStr = ErrorStr & mErrorStr
+                If Not CncellationVoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLcMasterData.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, ErrorStr) Then
                     Return False
                 End If
             Else
-                ErrorStr = ErrorStr & mErrorStr
                 Return False
             End If
             Return True
@@ -203,7 +198,6 @@ Partial Public Class bibc
 
     Private Function LcReverSalVoucher(ByVal pBranchId As Integer, ByVal pTerminalId As Integer)
         Dim objLCData1 As New dIBC
-        Dim mErrorStr As String = ""
         Try
             ' This follows the same order as LcCancellationVoucher: validate both legs without
             ' inserting, update the LC master through UpdateLCRemAmount, then insert. Only the
@@ -211,19 +205,16 @@ Partial Public Class bibc
             ' differ.
             Dim pRemarks As String = "Lc Reversal Voucher Against Bill Type :" & ibctypeName & " Bill No : " & billnumber & " Bill Year : " & ibcyear
             'Generating Reversal Voucher
-            If VoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLCData1.GetLCCurrency(LcNo), True, Supervisor, pTerminalId, mErrorStr) Then
+            If VoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLCData1.GetLCCurrency(LcNo), True, Supervisor, pTerminalId, ErrorStr) Then
                 'updating LcMaster Table For Total,Rem And Line Amt
                 If Not objLCData1.UpdateLCRemAmount(LcNo, billamount) Then
                     Return False
                 End If
                 'Reversal Validation Completed
-                If VoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLCData1.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, mErrorStr) Then
-                Else
-                    ErrorStr = ErrorStr & mErrorStr
+                If Not VoucherPosting(pBranchId, CDbl(billamount), pRemarks, objLCData1.GetLCCurrency(LcNo), False, Supervisor, pTerminalId, ErrorStr) Then
                     Return False
                 End If
             Else
-                ErrorStr = ErrorStr & mErrorStr
                 Return False
             End If
             Return True
