@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 
 ''' <summary>
 ''' Business object for one scanned cheque record, looked up by Auto, TrnDate and BranchCode. The
-''' front and back images move between the properties and the row in chunks of conChunkSize.
+''' front and back images are copied between the properties and the row as whole strings.
 ''' </summary>
 Public Class bIWChqImage
     Inherits BusinessCommon
@@ -18,10 +18,6 @@ Public Class bIWChqImage
     Private mvarBranchCode As Integer
     Private mvarFrontSide As Object
     Private mvarBackSide As Object
-    ''' <summary>
-    ''' Chunk length in characters, used both for writing and for reading the images.
-    ''' </summary>
-    Private Const conChunkSize As Short = 5000
     Private rsMain As DataTable
     Private dr As DataRow
 
@@ -150,76 +146,43 @@ Public Class bIWChqImage
     End Function
 
     Private Sub FillRsWithImages(ByRef myImage As Object, ByVal ImageType As Short)
-        Dim tmpSize As Integer
-        Dim tmpPtr As Integer
-        Dim tmpImage As Object
         Try
-            tmpPtr = 0
-            ' A null or missing image leaves the column as it is, and nothing is appended.
-            If IsDBNull(myImage) Or IsNothing(myImage) Then
+            ' A null, missing or empty image leaves the column as it is.
+            If IsDBNull(myImage) Or IsNothing(myImage) OrElse Len(myImage) = 0 Then
                 Exit Sub
             End If
-            tmpSize = Len(myImage)
-            Do Until tmpPtr >= tmpSize
-                ' Mid is 1-based, hence tmpPtr + 1. A 12000-character image is sent as three
-                ' chunks starting at 1, 5001 and 10001, and the last chunk holds 2000 characters.
-                tmpImage = Mid(myImage, tmpPtr + 1, conChunkSize)
-                If ImageType = 1 Then
-                    rsMain.Rows(0).Item("FrontSide") = IIf(tmpPtr = 0, "", rsMain.Rows(0).Item("FrontSide")) & tmpImage
-                ElseIf ImageType = 2 Then
-                    rsMain.Rows(0).Item("BackSide") = IIf(tmpPtr = 0, "", rsMain.Rows(0).Item("BackSide")) & tmpImage
-                End If
-                tmpPtr = tmpPtr + conChunkSize
-            Loop
+            If ImageType = 1 Then
+                rsMain.Rows(0).Item("FrontSide") = CStr(myImage)
+            ElseIf ImageType = 2 Then
+                rsMain.Rows(0).Item("BackSide") = CStr(myImage)
+            End If
             Exit Sub
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillRsWithImages", g_modName)
-        Finally
-            tmpImage = Nothing
         End Try
     End Sub
 
     Private Sub FillImageFromRS(ByRef myImage As Object, ByVal ImageType As Short)
-        Dim tmpSize As Integer
-        Dim tmpPtr As Integer
-        Dim tmpImage As Object
         Try
-            tmpImage = DBNull.Value
-            tmpPtr = 0
-
-            ' Side 1 is FrontSide and side 2 is BackSide. Any other number leaves tmpSize at 0 and
-            ' gives an empty string.
+            ' Side 1 is FrontSide and side 2 is BackSide. Any other number gives an empty string.
             If ImageType = 1 Then
                 If IsDBNull(rsMain.Rows(0).Item("FrontSide")) Then
                     myImage = DBNull.Value
                     Exit Sub
                 End If
-                tmpSize = Len(rsMain.Rows(0).Item("FrontSide"))
+                myImage = CStr(rsMain.Rows(0).Item("FrontSide"))
             ElseIf ImageType = 2 Then
                 If IsDBNull(rsMain.Rows(0).Item("BackSide")) Then
                     myImage = DBNull.Value
                     Exit Sub
                 End If
-                tmpSize = Len(rsMain.Rows(0).Item("BackSide"))
+                myImage = CStr(rsMain.Rows(0).Item("BackSide"))
+            Else
+                myImage = ""
             End If
-
-            ' Starting from an empty string lets each chunk be joined on. Reads run ceiling(size /
-            ' 5000) times, so a length of 12000 takes three reads.
-            myImage = ""
-            Do Until tmpPtr >= tmpSize
-                If ImageType = 1 Then
-                    tmpImage = Mid(rsMain.Rows(0).Item("FrontSide"), tmpPtr + 1, conChunkSize)
-                ElseIf ImageType = 2 Then
-                    tmpImage = Mid(rsMain.Rows(0).Item("BackSide"), tmpPtr + 1, conChunkSize)
-                End If
-                myImage = myImage & tmpImage
-                tmpPtr = tmpPtr + conChunkSize
-            Loop
             Exit Sub
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillValuesFromRS", g_modName)
-        Finally
-            tmpImage = Nothing
         End Try
     End Sub
 
