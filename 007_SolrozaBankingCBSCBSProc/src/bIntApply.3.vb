@@ -307,25 +307,23 @@ Partial Public Class bIntApply
             rsTemp.RowFilter = " isnull(InterestIndDr,0) = 0 and isnull(AgClgInterest,0) > 0 "
 
             For i = 0 To rsTemp.Count - 1
-                If (((IsDBNull(rsTemp(i)("InterestIndDr"))) OrElse (rsTemp(i)("InterestIndDr") = 0)) And (rsTemp(i)("AgClgInterest") > 0)) Then
-                    vnDTAmount = rsTemp(i)("AgClgInterest")
-                    roundOffVal = CDec(IIf(IsDBNull(dr("DebitInterestRoundOff")), 0, dr("DebitInterestRoundOff")))
-                    ' This uses Math.Round, not RoundOff, with the setting as a digit count, and
-                    ' it applies no minimum charge. Math.Round rounds midpoints to even, so 12.345
-                    ' at 2 digits gives 12.34. A count outside 0 to 28 throws.
-                    vnDTAmount = Math.Round(vnDTAmount, roundOffVal)
-                    vnBrNormalAgCl = vnBrNormalAgCl + vnDTAmount
+                vnDTAmount = rsTemp(i)("AgClgInterest")
+                roundOffVal = CDec(IIf(IsDBNull(dr("DebitInterestRoundOff")), 0, dr("DebitInterestRoundOff")))
+                ' This uses Math.Round, not RoundOff, with the setting as a digit count, and
+                ' it applies no minimum charge. Math.Round rounds midpoints to even, so 12.345
+                ' at 2 digits gives 12.34. A count outside 0 to 28 throws.
+                vnDTAmount = Math.Round(vnDTAmount, roundOffVal)
+                vnBrNormalAgCl = vnBrNormalAgCl + vnDTAmount
 
-                    vnDTCrDr = EnumClass.CRDR.Interest_Received
-                    vsDTParticular = "Normal AgCl. Int. "
-                    vnDTAcNo = rsTemp(i)("AcNo")
-                    vnDTTrnType = TransactionTypeEnum.IntAppl
-                    vnDTBrCode = rsTemp(i)("BranchCode")
-                    vnDTVchType = 1010
-                    strChargeAcName = rsTemp(i)("AcNo") & " - " & rsTemp(i)("Name").ToString.Trim & " Currency : " & IIf(IsDBNull(rsTemp(i)("CurrencyCode")), "", rsTemp(i)("CurrencyCode"))
-                    RaiseEvent InfoMsg(strChargeAcName)
-                    sSaveDailyTrn()
-                End If
+                vnDTCrDr = EnumClass.CRDR.Interest_Received
+                vsDTParticular = "Normal AgCl. Int. "
+                vnDTAcNo = rsTemp(i)("AcNo")
+                vnDTTrnType = TransactionTypeEnum.IntAppl
+                vnDTBrCode = rsTemp(i)("BranchCode")
+                vnDTVchType = 1010
+                strChargeAcName = rsTemp(i)("AcNo") & " - " & rsTemp(i)("Name").ToString.Trim & " Currency : " & IIf(IsDBNull(rsTemp(i)("CurrencyCode")), "", rsTemp(i)("CurrencyCode"))
+                RaiseEvent InfoMsg(strChargeAcName)
+                sSaveDailyTrn()
             Next
         Catch excp As Exception
             Throw LANVOVEXError(excp, cFunName, g_modName)

@@ -253,8 +253,6 @@ Partial Public Class bIntApply
             Dim RDView As DataView
 
             Dim i As Int32
-            Dim vnIntIndFLDSIQ As Int16
-            Dim vnDrInt As Decimal
             Dim roundMult As Int32
 
             RDView = rsAcMst.DefaultView
@@ -262,28 +260,24 @@ Partial Public Class bIntApply
             RDView.RowFilter = " isnull(InterestIndFLDSIQ,0) = 0  and isnull(FLDSIQInterest,0) > 0 "
 
             For i = 0 To RDView.Count - 1
-                vnIntIndFLDSIQ = IIf(IsDBNull(RDView(i)("InterestIndFLDSIQ")), 0, RDView(i)("InterestIndFLDSIQ"))
-                vnDrInt = IIf(IsDBNull(RDView(i)("FLDSIQInterest")), 0, RDView(i)("FLDSIQInterest"))
-                If vnIntIndFLDSIQ = 0 And vnDrInt > 0 Then
-                    vnDTAmount = RDView(i)("FLDSIQInterest")
+                vnDTAmount = RDView(i)("FLDSIQInterest")
 
-                    roundMult = CInt(IIf(IsDBNull(dr("DebitInterestRoundOff")), 0, dr("DebitInterestRoundOff")))
+                roundMult = CInt(IIf(IsDBNull(dr("DebitInterestRoundOff")), 0, dr("DebitInterestRoundOff")))
 
-                    vnDTAmount = RoundOff(vnDTAmount, roundMult)
+                vnDTAmount = RoundOff(vnDTAmount, roundMult)
 
-                    vnBrPenal = vnBrPenal + vnDTAmount
+                vnBrPenal = vnBrPenal + vnDTAmount
 
-                    vnDTCrDr = 6
-                    vsDTParticular = "Penal Dr. Int. "
-                    vnDTAcNo = RDView(i)("AcNo")
-                    vnDTTrnType = TransactionTypeEnum.IntAppl
+                vnDTCrDr = 6
+                vsDTParticular = "Penal Dr. Int. "
+                vnDTAcNo = RDView(i)("AcNo")
+                vnDTTrnType = TransactionTypeEnum.IntAppl
 
-                    vnDTBrCode = RDView(i)("BranchCode")
-                    vnDTVchType = VoucherTypesEnum.Penal_Interest
+                vnDTBrCode = RDView(i)("BranchCode")
+                vnDTVchType = VoucherTypesEnum.Penal_Interest
 
-                    sSaveDailyTrn()
+                sSaveDailyTrn()
 
-                End If
             Next i
 
 
