@@ -406,40 +406,36 @@ ERR_PROC:
             'Bullion Rates
 
             vObjBullionRates = New dBullionRates
-            Try
-                vRs = vObjBullionRates.GetRecordListForDayBegin
-                vDv = vRs.DefaultView
-                ' The date is formatted in the en-US culture so the month abbreviation does not
-                ' depend on the machine's culture. If any rate already exists for the working
-                ' date, nothing is copied, so a rerun on the same date adds no duplicates.
-                vDv.RowFilter = "RateDate='" & Me.WorkingDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & "' "
-                If vDv.Count = 0 Then
-                    vDv.RowFilter = ""
-                    vRsNew = vRs.Copy
-                    For Each vRow In vRs.Rows
-                        vRowNew = vRsNew.NewRow
-                        For Each vcol As DataColumn In vRs.Columns
-                            If vcol.ColumnName.ToUpper = "BOOLEANCATEGORY" Then
-                                ' BOOLEANCATEGORY is converted through Val so the value stored is
-                                ' numeric.
-                                vRowNew.Item(vcol.ColumnName) = Val(vRow.Item(vcol.ColumnName).ToString)
-                            Else
-                                vRowNew.Item(vcol.ColumnName) = vRow.Item(vcol.ColumnName)
-                            End If
-                        Next
-
-                        ' Every copied rate row is re-dated to the working date. All other columns
-                        ' keep the previous values.
-                        vRowNew.Item("RateDate") = Me.WorkingDate
-
-                        vRsNew.Rows.Add(vRowNew)
+            vRs = vObjBullionRates.GetRecordListForDayBegin
+            vDv = vRs.DefaultView
+            ' The date is formatted in the en-US culture so the month abbreviation does not
+            ' depend on the machine's culture. If any rate already exists for the working
+            ' date, nothing is copied, so a rerun on the same date adds no duplicates.
+            vDv.RowFilter = "RateDate='" & Me.WorkingDate.ToString("dd/MMM/yyyy", New System.Globalization.CultureInfo("en-US")) & "' "
+            If vDv.Count = 0 Then
+                vDv.RowFilter = ""
+                vRsNew = vRs.Copy
+                For Each vRow In vRs.Rows
+                    vRowNew = vRsNew.NewRow
+                    For Each vcol As DataColumn In vRs.Columns
+                        If vcol.ColumnName.ToUpper = "BOOLEANCATEGORY" Then
+                            ' BOOLEANCATEGORY is converted through Val so the value stored is
+                            ' numeric.
+                            vRowNew.Item(vcol.ColumnName) = Val(vRow.Item(vcol.ColumnName).ToString)
+                        Else
+                            vRowNew.Item(vcol.ColumnName) = vRow.Item(vcol.ColumnName)
+                        End If
                     Next
-                    vObjBullionRates.InsertUpdateRecord(vRsNew)
 
-                End If
-            Catch ex As Exception
-                Throw
-            End Try
+                    ' Every copied rate row is re-dated to the working date. All other columns
+                    ' keep the previous values.
+                    vRowNew.Item("RateDate") = Me.WorkingDate
+
+                    vRsNew.Rows.Add(vRowNew)
+                Next
+                vObjBullionRates.InsertUpdateRecord(vRsNew)
+
+            End If
 
             'Bullion Stocks
             vObjBullionStocks = New dBullionStocks
