@@ -157,18 +157,14 @@ Public Class bLoanRepaymentSchColl
         Dim mChangeHist As New bChangeHistory
         Dim objNumbers As New bRunningNumbers
         Dim intValueDate As Object
-        Dim fValue As Boolean
         Dim lngHistoryNo As Integer
         Dim pTableName As String
         Dim lngCtr As Integer
         Dim objRepaymentSch As New bLoanRepaymentsSchedule
         Dim objRepaymentSchColl As New bLoanRepaymentSchColl
         Try
-            fValue = False
-
             ' A delete request returns at once and records no change history.
             If UpdateMode = DataUpdateEnum.Delete Then
-                fValue = True
                 GoTo Save_Exit
             End If
 
@@ -203,16 +199,14 @@ Public Class bLoanRepaymentSchColl
                                                         AccountOpeningProcessEnum.Other, Nothing)
                             ' Leaves after the first entry that gets a history row, so later
                             ' entries are not checked.
-                            fValue = True
                             GoTo Save_Exit
                         End If
                     End If
                 Next
             End With
-            fValue = True
 
 Save_Exit:
-            Save = fValue
+            Save = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Save", g_modName)
         End Try
