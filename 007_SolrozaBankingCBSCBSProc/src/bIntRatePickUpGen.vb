@@ -266,7 +266,6 @@ Public Class bIntRatePickUpGen : Inherits BusinessCommon
                     tmpRes = .InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsCat)
                 End With
             End If
-            pobjIntRtPkCat = New bIntRatePickCategory
             If tmpRes = True Then
                 With pobjIntRtPkCat
                     tmpRes = pobjIntRtPkSlab.InsertByRs(EnumClass.DataUpdateEnum.Insert, mvarRsSlab)
