@@ -648,32 +648,24 @@ Public Class bInsuranceMaster
             End If
             ' UpdateMode 1 adds a new row. Any other value reloads the stored row and overwrites
             ' its first row.
+            If IsNothing(blnCstSecurityLine) Then
+                ' On an update, if this lookup returns no rows, FillRs fails at Rows(0) and the
+                ' error is raised through LANVOVEXError.
+                rsMain = MyData.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , , IsforDeposit)
+            ElseIf UpdateMode = 1 Then
+                rsMain = MyData.GetRecord(CustNo, 0, 0, IsDummy, blnCstSecurityLine, False, , IsforDeposit)
+            Else
+                ' The customer-line update looks up by CustNo, SecurityCode and SecuritySrNo.
+                ' The insert path above uses CustNo with 0 and 0.
+                rsMain = MyData.GetRecord(CustNo, SecurityCode, SecuritySrNo, IsDummy, blnCstSecurityLine, blnNewCustSecLine, , IsforDeposit)
+            End If
+
             If UpdateMode = 1 Then
-                If IsNothing(blnCstSecurityLine) Then
-                    rsMain = MyData.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , , IsforDeposit)
-                Else
-
-                    rsMain = MyData.GetRecord(CustNo, 0, 0, IsDummy, blnCstSecurityLine, False, , IsforDeposit)
-                End If
-
                 ' The lookup above gives rsMain the table's columns, so NewRow has the right
                 ' schema. The new row is put first, because FillRs always writes Rows(0), and the
                 ' properties are left as the caller set them.
                 dr = rsMain.NewRow
                 rsMain.Rows.InsertAt(dr, 0)
-            Else
-                If IsNothing(blnCstSecurityLine) Then
-                    ' If this lookup returns no rows, FillRs fails at Rows(0) and the error is
-                    ' raised through LANVOVEXError.
-                    rsMain = MyData.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, , , , IsforDeposit)
-                Else
-
-                    ' The customer-line update looks up by CustNo, SecurityCode and SecuritySrNo.
-                    ' The insert path above uses CustNo with 0 and 0.
-                    rsMain = MyData.GetRecord(CustNo, SecurityCode, SecuritySrNo, IsDummy, blnCstSecurityLine, blnNewCustSecLine, , IsforDeposit)
-
-                End If
-
             End If
             Call FillRs()
 
