@@ -325,7 +325,6 @@ Public Class bInActiveAccountHistory
                         Supervisor = iSpr
                         lblnReturn = GenerateInActiveChargesEntries()
                         If lblnReturn = False Then
-                            PassReject = False
                             Exit Function
                         End If
                     ElseIf Status = AuthStatusEnum.HoldForReversal Then
