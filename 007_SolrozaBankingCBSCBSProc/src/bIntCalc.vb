@@ -1376,8 +1376,8 @@ Public Class bIntCalc
                     ' With step 0.05 and 13.47: 0.47 × 20 = 9.4, Int gives 9, 9 / 20 × 100 = 45,
                     ' so the result is 13 + 0.45 = 13.45.
                     Dim RoundV As Integer = CInt(Fix(CDbl(AcType.LateIntRoundOff) * 500) * 0.001)
-                    Dim RoundValue As Integer = CInt(1 / CDbl(AcType.LateIntRoundOff))
                     If AcType.LateIntRoundOff <= 1 Then
+                        Dim RoundValue As Integer = CInt(1 / CDbl(AcType.LateIntRoundOff))
                         RoundInt = mLateInt - Fix(mLateInt) + RoundV
                         RoundInt = Int(RoundInt * RoundValue)
                         RoundInt = Int(RoundInt / RoundValue * 100)
