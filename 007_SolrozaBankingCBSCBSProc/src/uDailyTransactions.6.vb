@@ -414,9 +414,7 @@ Partial Public Class uDailyTransactions
         Dim HostID As CBSData.dCommon.HostEnum
         Dim Balance As Decimal
         Try
-            ' The call fills OffLineBankLimit with the pending total and PendingOffLineAmount with
-            ' the bank limit; the lines below read them so.
-            Ans = IsBranchOffLine(OffLineBankLimit, PendingOffLineAmount, OffLineBranchLimit, HostID)
+            Ans = IsBranchOffLine(PendingOffLineAmount, OffLineBankLimit, OffLineBranchLimit, HostID)
             If Ans = True Then
                 With Accounts.AccountMaster
                     ' Example: clear balance 10000, frozen 2000, drawing power 5000 gives 13000.
@@ -424,24 +422,24 @@ Partial Public Class uDailyTransactions
                 End With
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0068"), VB6.Format(Balance, "##########0.00")) & "|"
                 WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0069"), VB6.Format(OffLineBranchLimit, "##########0.00")) & "|"
-                WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0070"), VB6.Format(PendingOffLineAmount, "##########0.00")) & "|"
-                WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0071"), VB6.Format(OffLineBankLimit, "##########0.00")) & "|"
+                WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0070"), VB6.Format(OffLineBankLimit, "##########0.00")) & "|"
+                WarningMessages = WarningMessages & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0071"), VB6.Format(PendingOffLineAmount, "##########0.00")) & "|"
                 ' Bank host: 13000 plus pending 1000 gives 14000. With bank limit 3000 and branch limit
                 ' 5000, 14000 exceeds 8000, so 11000 remains. If it exceeds only the branch limit,
                 ' it is capped at the branch limit.
                 If HostID = CBSData.dCommon.HostEnum.eHostBank Then
-                    AvailableOffLimits = Balance + OffLineBankLimit
-                    If AvailableOffLimits > (PendingOffLineAmount + OffLineBranchLimit) Then
-                        AvailableOffLimits = AvailableOffLimits - PendingOffLineAmount
+                    AvailableOffLimits = Balance + PendingOffLineAmount
+                    If AvailableOffLimits > (OffLineBankLimit + OffLineBranchLimit) Then
+                        AvailableOffLimits = AvailableOffLimits - OffLineBankLimit
                     ElseIf AvailableOffLimits > OffLineBranchLimit Then
                         AvailableOffLimits = OffLineBranchLimit
                     End If
                 ElseIf HostID = CBSData.dCommon.HostEnum.eHostBranch Then
                     ' Branch host: the branch limit is subtracted and the pending total added, then
                     ' the result is capped at pending plus bank limit.
-                    AvailableOffLimits = Balance - OffLineBranchLimit + OffLineBankLimit
-                    If PendingOffLineAmount + OffLineBankLimit < AvailableOffLimits Then
-                        AvailableOffLimits = PendingOffLineAmount + OffLineBankLimit
+                    AvailableOffLimits = Balance - OffLineBranchLimit + PendingOffLineAmount
+                    If OffLineBankLimit + PendingOffLineAmount < AvailableOffLimits Then
+                        AvailableOffLimits = OffLineBankLimit + PendingOffLineAmount
                     End If
                 End If
                 'Transaction Amount is more than available off line limit Then
