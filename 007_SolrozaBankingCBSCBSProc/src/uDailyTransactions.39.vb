@@ -51,7 +51,6 @@ Partial Public Class uDailyTransactions
             ObjDepMast = Nothing
         Catch ex As Exception
             ErrorStr = ex.Message
-            RejectDepositTransactions = False
 
         End Try
 
