@@ -166,13 +166,7 @@ Partial Public Class uDailyTransactions
                 DaysInMonth = DateTime.DaysInMonth(mDate.Year, mDate.Month)
                 ' Clamp a day the target month lacks: 31 in a 30-day month becomes 30; 31 in a
                 ' 28-day month becomes 28 (DaysInMonth).
-                If mD > DaysInMonth Then
-                    mD = mD - 1
-
-                    If mD > DaysInMonth Then
-                        mD = DaysInMonth
-                    End If
-                End If
+                If mD > DaysInMonth Then mD = DaysInMonth
                 mDate = New Date(mDate.Year, mDate.Month, mD)
 
                 .FirstInstDate = mDate
