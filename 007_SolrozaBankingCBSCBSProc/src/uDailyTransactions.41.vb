@@ -59,24 +59,26 @@ Partial Public Class uDailyTransactions
 
 
             objChgCalc = New bChargeCalc
-            Dim blnLienPattern As Boolean = False
+            Dim strPattern As String
+            Dim strSubPattern As String
 
 
             ' Bank nature 11 uses the agent's lien commission pattern only when the deposit is
             ' under lien and both lien pattern fields are filled. In every other case the standard
             ' pattern is used.
             If GetBankNature() = 11 And Me.Accounts.DepositMaster.Lien = 1 And DailyAgent.CommPatternForLien <> "" And DailyAgent.CommSubPatternNoForLien <> "" Then
-
-                curCommAmt = objChgCalc.GetRunTimeChgForPatternSubPattern(DailyAgent.CollectionAccount, enumChargeReason.chargeRsn_DailyDeposit_Payment_Commission, DailyAgent.CommPatternForLien, DailyAgent.CommSubPatternNoForLien, 0, curMaturityAmount, curMaturityAmount, DailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
-                blnLienPattern = True
+                strPattern = DailyAgent.CommPatternForLien
+                strSubPattern = DailyAgent.CommSubPatternNoForLien
             Else
-                curCommAmt = objChgCalc.GetRunTimeChgForPatternSubPattern(DailyAgent.CollectionAccount, enumChargeReason.chargeRsn_DailyDeposit_Payment_Commission, DailyAgent.CommPattern, DailyAgent.CommSubPatternNo, 0, curMaturityAmount, curMaturityAmount, DailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
+                strPattern = DailyAgent.CommPattern
+                strSubPattern = DailyAgent.CommSubPatternNo
             End If
+            curCommAmt = objChgCalc.GetRunTimeChgForPatternSubPattern(DailyAgent.CollectionAccount, enumChargeReason.chargeRsn_DailyDeposit_Payment_Commission, strPattern, strSubPattern, 0, curMaturityAmount, curMaturityAmount, DailyAgent.BranchCode, False, False, 0, 0, "", "", 0, False, 0, 0)
 
             objChgsbpattern = New bChargesSubPattern
 
             ' A RoundOff1 of zero or less leaves the calculated commission unrounded.
-            If objChgsbpattern.GetRecord(IIf(blnLienPattern, DailyAgent.CommPatternForLien, DailyAgent.CommPattern), IIf(blnLienPattern, DailyAgent.CommSubPatternNoForLien, DailyAgent.CommSubPatternNo), Nothing) Then
+            If objChgsbpattern.GetRecord(strPattern, strSubPattern, Nothing) Then
                 If objChgsbpattern.RoundOff1 > 0 Then
                     curCommAmt = AmountRoundOff(curCommAmt, objChgsbpattern.RoundOff1, False)
                 End If
