@@ -160,12 +160,7 @@ Partial Public Class uDailyTransactions
                                             ' On failure the function exits here. The account
                                             ' master written above and any earlier loop rows are
                                             ' not undone in this method.
-                                            bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                            If Not bAcctsRecordfound Then
-                                                lRetVal = False
-                                                ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                                Exit Function
-                                            End If
+                                            If Not SaveLoanDetails() Then Exit Function
 
                                             ' The schedules are adjusted with the Acno, TrnDate
                                             ' and Amount of the current row.
@@ -269,12 +264,7 @@ Partial Public Class uDailyTransactions
                                     .PaidInstalment = .DueInstalment + ((lDeposit - lDue) / .InstalmentAmount)
                                 End If
 
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
 
                                 .UnMarkPaidDateInRepaySchd(AcNo, Amount, .InstalmentAmount)
                                 objDisbSchd.ReverseUsedAmtInSchd(AcNo, TrnDate, Amount)
@@ -294,12 +284,7 @@ Partial Public Class uDailyTransactions
                             End With
 
 
-                            bAcctsRecordfound = Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                            If Not bAcctsRecordfound Then
-                                lRetVal = False
-                                ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                Exit Function
-                            End If
+                            If Not SaveLoanDetails() Then Exit Function
 
                             ' Penal is not counted toward instalments. Paid dates are marked only
                             ' with the part of Amount left after penal, and only when that part is
@@ -324,24 +309,14 @@ Partial Public Class uDailyTransactions
                                     ' Once no principal is left, the last disbursement date is
                                     ' cleared to a database null.
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
-                                    bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                    If Not bAcctsRecordfound Then
-                                        lRetVal = False
-                                        ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                        Exit Function
-                                    End If
+                                    If Not SaveLoanDetails() Then Exit Function
                                     bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount + mSerChgAmt)
                                 End With
                             Else
                                 With Accounts.LoanDetails
                                     .Principle = .Principle - Amount
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
-                                    bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                    If Not bAcctsRecordfound Then
-                                        lRetVal = False
-                                        ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                        Exit Function
-                                    End If
+                                    If Not SaveLoanDetails() Then Exit Function
                                     bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount)
                                 End With
 
@@ -354,12 +329,7 @@ Partial Public Class uDailyTransactions
                         If VoucherType = VoucherTypesEnum.DrMarginMoneLoanEntry Then
                             With Accounts.LoanDetails
                                 .Principle = .Principle + Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                                 bAcctsRecordfound = UpdateDisbursementSchedule()
                             End With
                         End If
@@ -369,36 +339,21 @@ Partial Public Class uDailyTransactions
                         If VoucherType = VoucherTypesEnum.LoanServiceChargesEntry Then
                             With Accounts.LoanDetails
                                 .DueCharges = .DueCharges - Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
                         If VoucherType = VoucherTypesEnum.LoanInterestDebit Then
                             With Accounts.LoanDetails
                                 .DueInterest = .DueInterest - Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
                         If VoucherType = VoucherTypesEnum.LoanPenalChargesEntry Then
                             With Accounts.LoanDetails
                                 .DuePenal = .DuePenal - Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
@@ -407,36 +362,21 @@ Partial Public Class uDailyTransactions
                         If VoucherType = VoucherTypesEnum.CrMarginMoneyLoanEntry Then
                             With Accounts.LoanDetails
                                 .DueInterest = .DueInterest + Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
                         If VoucherType = VoucherTypesEnum.PostageChargesEntry Then
                             With Accounts.LoanDetails
                                 .DueCharges = .DueCharges + Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
                         If VoucherType = VoucherTypesEnum.PenalInterestChargesEntry Then
                             With Accounts.LoanDetails
                                 .DuePenal = .DuePenal + Amount
-                                bAcctsRecordfound = .InsertUpdateRecord(DataUpdateEnum.InsertUpdate)
-                                If Not bAcctsRecordfound Then
-                                    lRetVal = False
-                                    ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
-                                    Exit Function
-                                End If
+                                If Not SaveLoanDetails() Then Exit Function
                             End With
                         End If
 
@@ -474,6 +414,12 @@ Partial Public Class uDailyTransactions
             Throw LANVOVEXError(ex, "DeleteLoanTransaction", g_modName)
         End Try
         Return lRetVal
+    End Function
+
+    Private Function SaveLoanDetails() As Boolean
+        If Accounts.LoanDetails.InsertUpdateRecord(DataUpdateEnum.InsertUpdate) Then Return True
+        ErrorStr = GetBusinessMessage(BusinessResource.TransResource, "Trn0417")
+        Return False
     End Function
 
     ''----------------------------------------------------------------------------------------------------
