@@ -154,7 +154,6 @@ Partial Public Class uDailyTransactions
             End If
 
         Catch ex As Exception
-            GenerateFundsSweepingVouchers = False
             RaiseEvent NotifyEventMsg(ex.Message)
         End Try
     End Function
