@@ -223,21 +223,17 @@ Partial Public Class uCleringTransactions
                         ' Any error while resetting a booking status is rethrown and stops the
                         ' batch, though the cheque row is already saved as returned. These calls
                         ' expect rsMain to hold a row with an FDBookingAuto column.
-                        Try
-                            'That code was needed for RBI
-                            If VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
-                                Call New CBSData.dDepositBooking().UpdateFDBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
-                            End If
-                            If VoucherType = 1088 Then
-                                Call New CBSData.dLoanPreCloser().UpdateBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
-                            End If
+                        'That code was needed for RBI
+                        If VoucherType = Enums.EnumClass.VoucherTypesEnum.FixedDeposit Or VoucherType = Enums.EnumClass.VoucherTypesEnum.vtOverdueFDClosing Then
+                            Call New CBSData.dDepositBooking().UpdateFDBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
+                        End If
+                        If VoucherType = 1088 Then
+                            Call New CBSData.dLoanPreCloser().UpdateBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
+                        End If
 
-                            If VoucherType = 1089 Then
-                                Call New CBSData.dLoanSubsidyTrn().UpdateBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
-                            End If
-                        Catch Ex As Exception
-                            Throw
-                        End Try
+                        If VoucherType = 1089 Then
+                            Call New CBSData.dLoanSubsidyTrn().UpdateBookingStatus(Val(rsMain.Rows(0)("FDBookingAuto").ToString), 4)
+                        End If
 
                         UpdateTrnClgDetails()
                         ' Only cheques whose record update succeeded add to the batch total posted
