@@ -272,204 +272,198 @@ Partial Public Class uDailyTransactions
     Private Sub UpdateIBITDetails(ByRef UpdateMode As DataUpdateEnum, Optional ByVal mSupervisor As Integer = 0)
         Dim i As Boolean
 
-        Try
+        If (VoucherType <> VoucherTypesEnum.DemandDraft And VoucherType <> VoucherTypesEnum.InstrumentSales And VoucherType <> VoucherTypesEnum.InstruClearingChrg) Then Exit Sub
 
-            If (VoucherType <> VoucherTypesEnum.DemandDraft And VoucherType <> VoucherTypesEnum.InstrumentSales And VoucherType <> VoucherTypesEnum.InstruClearingChrg) Then Exit Sub
+        If PostOffLine Then Exit Sub
 
-            If PostOffLine Then Exit Sub
+        ' Created on demand so a save can run without a caller-supplied IBIT.
+        If (IBIT Is Nothing) Then
+            IBIT = New bibit
+        End If
 
-            ' Created on demand so a save can run without a caller-supplied IBIT.
-            If (IBIT Is Nothing) Then
-                IBIT = New bibit
-            End If
-
-            With IBIT
-                If (VoucherType = VoucherTypesEnum.InstruClearingChrg) Then
-                    If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
-                        .RespondAuto = mvarAuto
-                        .RespondDate = mvarTrnDate
-                        .RespondOperator = mvarOperator
-                        .Status = PendingTransactionEnum.Copied
-                        ' On authorisation a clearing charge gets Ind 5 when CrDr is below 4,
-                        ' otherwise 6, and Status ends equal to Ind.
-                        If (.CrDr < 4) Then
-                            .Ind = 5
-                        Else
-                            .Ind = 6
-                        End If
-                        .Status = .Ind
+        With IBIT
+            If (VoucherType = VoucherTypesEnum.InstruClearingChrg) Then
+                If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
+                    .RespondAuto = mvarAuto
+                    .RespondDate = mvarTrnDate
+                    .RespondOperator = mvarOperator
+                    .Status = PendingTransactionEnum.Copied
+                    ' On authorisation a clearing charge gets Ind 5 when CrDr is below 4,
+                    ' otherwise 6, and Status ends equal to Ind.
+                    If (.CrDr < 4) Then
+                        .Ind = 5
+                    Else
+                        .Ind = 6
                     End If
-
-                    If UpdateMode = DataUpdateEnum.Update Then
-                        If TrnProcessType = TransProcessEnum.Supervisor Then
-                            .Authorised = AuthorisedEnum.Authorised
-                            .RespondSupervisor = mSupervisor
-                        End If
-
-                        If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
-                            .RespondAuto = 0
-                            .RespondDate = DBNull.Value
-                            .RespondOperator = 0
-                            ' Revoking puts the clearing charge back to the same Ind values a
-                            ' draft gets on save, 2 or 1.
-                            If (.CrDr < 4) Then
-                                .Ind = 2
-                            Else
-                                .Ind = 1
-                            End If
-                            .Status = .Ind
-                        End If
-                    End If
-
-                    ' Clearing charges are always written with Modify whatever UpdateMode
-                    ' says, so the IBIT record must already exist.
-                    i = .InsertUpdateRecord(DataUpdateEnum.Update)
+                    .Status = .Ind
                 End If
 
-                If (VoucherType = VoucherTypesEnum.DemandDraft) Then
-                    ' On authorisation the draft record is refreshed from the current
-                    ' transaction's account, branch, date, amount and nature.
-                    If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
-                        .AcNo = AcNo
-                        .BranchCode = BranchCode
-                        .TrnDate = TrnDate
-                        .Amount = Amount
-                        .CrDr = CShort(CrDr)
-                        .TrnType = TrnType
+                If UpdateMode = DataUpdateEnum.Update Then
+                    If TrnProcessType = TransProcessEnum.Supervisor Then
+                        .Authorised = AuthorisedEnum.Authorised
+                        .RespondSupervisor = mSupervisor
                     End If
 
-                    If (UpdateMode = DataUpdateEnum.Insert) Then
-                        .Authorised = AuthorisedEnum.UnAuthorised
-                        ' Ind and Status follow the nature code: 2 when CrDr is below 4,
-                        ' otherwise 1.
-                        If (CrDr < 4) Then
+                    If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
+                        .RespondAuto = 0
+                        .RespondDate = DBNull.Value
+                        .RespondOperator = 0
+                        ' Revoking puts the clearing charge back to the same Ind values a
+                        ' draft gets on save, 2 or 1.
+                        If (.CrDr < 4) Then
                             .Ind = 2
                         Else
                             .Ind = 1
                         End If
-
                         .Status = .Ind
-                        .Amount = Amount
-                        .IssueOperator = Operator_Renamed
-                        ' A newly saved draft starts with Number 0.
-                        .Number = 0
+                    End If
+                End If
 
-                        .IBITdate = TrnDate
-                        ' Links the IBIT record to the daily transaction's auto number.
-                        .DailyAuto = mvarAuto
-                        ' The remittance currency fields are copied only when the draft is
-                        ' first saved.
-                        .CurrencyAmount = mvarCurrencyAmount
-                        .CurrencyCode = mvarCurrencyCode
-                        .CurrencyRate = mvarCurrencyRate
+                ' Clearing charges are always written with Modify whatever UpdateMode
+                ' says, so the IBIT record must already exist.
+                i = .InsertUpdateRecord(DataUpdateEnum.Update)
+            End If
+
+            If (VoucherType = VoucherTypesEnum.DemandDraft) Then
+                ' On authorisation the draft record is refreshed from the current
+                ' transaction's account, branch, date, amount and nature.
+                If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
+                    .AcNo = AcNo
+                    .BranchCode = BranchCode
+                    .TrnDate = TrnDate
+                    .Amount = Amount
+                    .CrDr = CShort(CrDr)
+                    .TrnType = TrnType
+                End If
+
+                If (UpdateMode = DataUpdateEnum.Insert) Then
+                    .Authorised = AuthorisedEnum.UnAuthorised
+                    ' Ind and Status follow the nature code: 2 when CrDr is below 4,
+                    ' otherwise 1.
+                    If (CrDr < 4) Then
+                        .Ind = 2
+                    Else
+                        .Ind = 1
                     End If
 
-                    If UpdateMode = DataUpdateEnum.Update Then
-                        ' Front-desk approval marks the draft authorised like a supervisor
-                        ' would, and then overrides Status with FrontDesk.
-                        If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Then
-                            .IssueSupervisor = mSupervisor
-                            .Authorised = AuthorisedEnum.Authorised
-                            If TrnProcessType = TransProcessEnum.FrontDesk Then .Status = PendingTransactionEnum.FrontDesk
+                    .Status = .Ind
+                    .Amount = Amount
+                    .IssueOperator = Operator_Renamed
+                    ' A newly saved draft starts with Number 0.
+                    .Number = 0
+
+                    .IBITdate = TrnDate
+                    ' Links the IBIT record to the daily transaction's auto number.
+                    .DailyAuto = mvarAuto
+                    ' The remittance currency fields are copied only when the draft is
+                    ' first saved.
+                    .CurrencyAmount = mvarCurrencyAmount
+                    .CurrencyCode = mvarCurrencyCode
+                    .CurrencyRate = mvarCurrencyRate
+                End If
+
+                If UpdateMode = DataUpdateEnum.Update Then
+                    ' Front-desk approval marks the draft authorised like a supervisor
+                    ' would, and then overrides Status with FrontDesk.
+                    If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Then
+                        .IssueSupervisor = mSupervisor
+                        .Authorised = AuthorisedEnum.Authorised
+                        If TrnProcessType = TransProcessEnum.FrontDesk Then .Status = PendingTransactionEnum.FrontDesk
+                    End If
+
+                    If TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
+                        .Status = PendingTransactionEnum.ReversedTransaction
+                    End If
+                End If
+
+                ' Only demand drafts pass UpdateMode through, so a Save here creates the
+                ' IBIT record.
+                i = .InsertUpdateRecord(UpdateMode)
+            ElseIf VoucherType = VoucherTypesEnum.InstrumentSales Then
+                If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
+                    .RespondAuto = mvarAuto
+                    .RespondDate = mvarTrnDate
+                    .RespondOperator = Operator_Renamed
+                    .CrDr = CShort(CrDr)
+                    .TrnType = TrnType
+
+                    ' Authorised instrument sales take Ind 4 when CrDr is below 4,
+                    ' otherwise 3.
+                    If .CrDr < 4 Then
+                        .Ind = 4
+                    Else
+                        .Ind = 3
+                    End If
+                    .Status = .Ind
+                End If
+
+                If UpdateMode = DataUpdateEnum.Update Then
+
+                    If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Or TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
+                        If TrnProcessType = TransProcessEnum.Supervisor Then
+                            .RespondSupervisor = mSupervisor
+                            .IsAuthoInRefBranch = 1
+                        End If
+                        If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
+                            .RespondAuto = 0
+                            .RespondDate = DBNull.Value
+                            .RespondSupervisor = 0
+                            .RespondOperator = 0
+                            .RespondRemark1 = ""
+                            .RespondRemark2 = ""
+                            .RespondRemark3 = ""
+                            .RespondRemark4 = ""
+                            .RespondRemark5 = ""
+                            If (.CrDr < 4) Then
+                                If (.CrDr = 1) Then .CrDr = 4
+                                If (.CrDr = 3) Then .CrDr = 6
+                                .Ind = 2
+                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
+                            Else
+                                If (.CrDr = 4) Then .CrDr = 1
+                                If (.CrDr = 6) Then .CrDr = 3
+                                .Ind = 1
+                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
+                            End If
+                            .Status = .Ind
+                            .TrnType = TrnType
                         End If
 
+                        ' Non-authorisation in the reference branch clears every respond
+                        ' field and resets Ind and Status, so the record reads as never
+                        ' answered.
                         If TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
-                            .Status = PendingTransactionEnum.ReversedTransaction
+                            .IsAuthoInRefBranch = 0
+                            .RespondAuto = 0
+                            .RespondDate = DBNull.Value
+                            .RespondSupervisor = 0
+                            .RespondOperator = 0
+                            .RespondRemark1 = ""
+                            .RespondRemark2 = ""
+                            .RespondRemark3 = ""
+                            .RespondRemark4 = ""
+                            .RespondRemark5 = ""
+                            If (.CrDr < 4) Then
+                                .Ind = 2
+                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
+                            Else
+                                .Ind = 1
+                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
+                            End If
+                            .Status = .Ind
                         End If
                     End If
-
-                    ' Only demand drafts pass UpdateMode through, so a Save here creates the
-                    ' IBIT record.
-                    i = .InsertUpdateRecord(UpdateMode)
-                ElseIf VoucherType = VoucherTypesEnum.InstrumentSales Then
-                    If TrnProcessType = TransProcessEnum.Authorisation Or TrnProcessType = TransProcessEnum.BackDatedAuthorisation Then
-                        .RespondAuto = mvarAuto
-                        .RespondDate = mvarTrnDate
-                        .RespondOperator = Operator_Renamed
-                        .CrDr = CShort(CrDr)
-                        .TrnType = TrnType
-
-                        ' Authorised instrument sales take Ind 4 when CrDr is below 4,
-                        ' otherwise 3.
-                        If .CrDr < 4 Then
-                            .Ind = 4
-                        Else
-                            .Ind = 3
-                        End If
-                        .Status = .Ind
-                    End If
-
-                    If UpdateMode = DataUpdateEnum.Update Then
-
-                        If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Or TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
-                            If TrnProcessType = TransProcessEnum.Supervisor Then
-                                .RespondSupervisor = mSupervisor
-                                .IsAuthoInRefBranch = 1
-                            End If
-                            If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
-                                .RespondAuto = 0
-                                .RespondDate = DBNull.Value
-                                .RespondSupervisor = 0
-                                .RespondOperator = 0
-                                .RespondRemark1 = ""
-                                .RespondRemark2 = ""
-                                .RespondRemark3 = ""
-                                .RespondRemark4 = ""
-                                .RespondRemark5 = ""
-                                If (.CrDr < 4) Then
-                                    If (.CrDr = 1) Then .CrDr = 4
-                                    If (.CrDr = 3) Then .CrDr = 6
-                                    .Ind = 2
-                                    If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
-                                Else
-                                    If (.CrDr = 4) Then .CrDr = 1
-                                    If (.CrDr = 6) Then .CrDr = 3
-                                    .Ind = 1
-                                    If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
-                                End If
-                                .Status = .Ind
-                                .TrnType = TrnType
-                            End If
-
-                            ' Non-authorisation in the reference branch clears every respond
-                            ' field and resets Ind and Status, so the record reads as never
-                            ' answered.
-                            If TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
-                                .IsAuthoInRefBranch = 0
-                                .RespondAuto = 0
-                                .RespondDate = DBNull.Value
-                                .RespondSupervisor = 0
-                                .RespondOperator = 0
-                                .RespondRemark1 = ""
-                                .RespondRemark2 = ""
-                                .RespondRemark3 = ""
-                                .RespondRemark4 = ""
-                                .RespondRemark5 = ""
-                                If (.CrDr < 4) Then
-                                    .Ind = 2
-                                    If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
-                                Else
-                                    .Ind = 1
-                                    If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
-                                End If
-                                .Status = .Ind
-                            End If
-                        End If
-                    End If
-                    ' Instrument sales are likewise always written with Modify, so the record
-                    ' must already exist.
-                    i = .InsertUpdateRecord(DataUpdateEnum.Update)
                 End If
+                ' Instrument sales are likewise always written with Modify, so the record
+                ' must already exist.
+                i = .InsertUpdateRecord(DataUpdateEnum.Update)
+            End If
 
-                If Not i Then
-                    Err.Raise(vbObjectError, "IBIT Details Save", "IBIT Details Not Saved Properly")
-                    Exit Sub
-                End If
-            End With
-
-        Catch ex As Exception
-            Throw
-        End Try
+            If Not i Then
+                Err.Raise(vbObjectError, "IBIT Details Save", "IBIT Details Not Saved Properly")
+                Exit Sub
+            End If
+        End With
 
     End Sub
 
