@@ -437,17 +437,12 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                End If
                ' When IsValid is False nothing is posted here and the function returns False
                ' before the adjust entry.
-               If .IsValid Then
-                  If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                     i = .TrnAuto
-                     ' Keeps the transaction number of the credit entry so that InsUpdPayToGov can
-                     ' pass it to InsUpdForGov.
-                     Me.DailyAuto = .TrnAuto
-                     mTrnScrollID = .ScrollID
-                  Else
-                     PostAcEntryforTDSGovPay = False
-                     GoTo ExitFunction
-                  End If
+               If .IsValid AndAlso .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                  i = .TrnAuto
+                  ' Keeps the transaction number of the credit entry so that InsUpdPayToGov can
+                  ' pass it to InsUpdForGov.
+                  Me.DailyAuto = .TrnAuto
+                  mTrnScrollID = .ScrollID
                Else
                   PostAcEntryforTDSGovPay = False
                   GoTo ExitFunction
@@ -497,13 +492,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
             Else
                .TrnType = 1
             End If
-            If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-               PostAcEntryforTDSGovPay = True
-               GoTo ExitFunction
-            Else
-               PostAcEntryforTDSGovPay = False
-               GoTo ExitFunction
-            End If
+            PostAcEntryforTDSGovPay = .InsertUpdateRecord(DataUpdateEnum.Insert)
          End With
 
       Catch ex As Exception
