@@ -513,11 +513,7 @@ ExitFunction:
       Dim ObjTDSPay As dTDSMaster
       Try
          ObjTDSPay = New dTDSMaster
-         If Me.PaymentMode = 2 Then
-            If PostAcEntryforTDSGovPay(True) = False Then Return False
-         Else
-            If PostAcEntryforTDSGovPay(False) = False Then Return False
-         End If
+         If Not PostAcEntryforTDSGovPay(Me.PaymentMode = 2) Then Return False
          InsUpdPayToGov = ObjTDSPay.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, PaymentRemarks, PaymentOpr, Me.DailyAuto, 0, Me.PaymentMode, 0)
       Catch ex As Exception
          Throw LANVOVEXError(ex, "InsUpdPayToGov", gModuleName)
