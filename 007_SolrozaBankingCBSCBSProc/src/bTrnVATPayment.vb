@@ -425,16 +425,12 @@ Public Class bTrnVatPayment
 
                     ' When IsValid fails, nothing is inserted here and the function returns False
                     ' before the account entry.
-                    If .IsValid() = True Then
-                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
-                            lgTrnauto = .TrnAuto
-                            ' DailyAuto is later passed to InsUpdForGov, which links the
-                            ' government payment record to this transaction.
-                            Me.DailyAuto = .TrnAuto
-                            lgDailyScrollID = .ScrollID
-                        Else
-                            Return False
-                        End If
+                    If .IsValid() AndAlso .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        lgTrnauto = .TrnAuto
+                        ' DailyAuto is later passed to InsUpdForGov, which links the
+                        ' government payment record to this transaction.
+                        Me.DailyAuto = .TrnAuto
+                        lgDailyScrollID = .ScrollID
                     Else
                         Return False
                     End If
