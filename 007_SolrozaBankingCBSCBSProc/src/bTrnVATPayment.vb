@@ -489,11 +489,7 @@ Public Class bTrnVatPayment
 
             ' PaymentMode 2 selects the BCPO path, which posts with the debit entry and the
             ' GovtChallan transaction type.
-            If Me.PaymentMode = 2 Then
-                If Me.PostAcEntryforVATGovPay(True) = False Then Return False
-            Else
-                If Me.PostAcEntryforVATGovPay(False) = False Then Return False
-            End If
+            If Not Me.PostAcEntryforVATGovPay(Me.PaymentMode = 2) Then Return False
 
             ' This call runs only when PostAcEntryforVATGovPay succeeded.
             Return lgData.InsUpdForGov(pStartDate, pEndDate, Me.PaymentDate, Me.PaymentBank, _
