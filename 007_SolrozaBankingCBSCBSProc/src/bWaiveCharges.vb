@@ -238,7 +238,6 @@ Public Class bWaiveCharges
                 .Item("EntryNode") = IIf(EntryNode = 0, DBNull.Value, EntryNode)
                 .Item("Spr") = IIf(Spr = 0, DBNull.Value, Spr)
                 .Item("AuthoNode") = IIf(AuthoNode = 0, DBNull.Value, AuthoNode)
-                .Item("Spr") = IIf(Spr = 0, DBNull.Value, Spr)
                 .Item("Status") = IIf(Status = 0, DBNull.Value, Status)
                 .Item("Authorised") = IIf(Authorised = 0, DBNull.Value, Authorised)
             End With
