@@ -122,6 +122,7 @@ Partial Public Class uDailyTransactions
                                                                          , 39, pPatNo, pSubPatNo, dblChargeAc, _
                                                                           crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
                                                                           False, False, 0, 0, "", "", 0, False, 0, 0)
+                        iCharge = 39
                     Else
                         'if exchange
                         'get the charge of exchange to be applied
@@ -130,12 +131,6 @@ Partial Public Class uDailyTransactions
                                                                          , 176, pPatNo, pSubPatNo, dblChargeAc, _
                                                                           crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
                                                                           False, False, 0, 0, "", "", 0, False, 0, 0)
-                    End If
-                    ' For MT and TT the charge code recorded for leakage is 39 for commission
-                    ' and 176 for exchange.
-                    If iCmExch = 1 Then
-                        iCharge = 39
-                    Else
                         iCharge = 176
                     End If
 
