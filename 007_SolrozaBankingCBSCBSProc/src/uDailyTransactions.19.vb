@@ -514,7 +514,7 @@ Partial Public Class uDailyTransactions
                 ElseIf IsDBNull(.PeriodFrom) Then
                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0331") & "|"
                     IsValidLocker = False
-                ElseIf Not IsDBNull(.PeriodFrom) AndAlso Trim(.PeriodFrom) = "" Then
+                ElseIf Trim(.PeriodFrom) = "" Then
                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0331") & "|"
                     IsValidLocker = False
                 ElseIf IsDBNull(.PeriodTo) Then
