@@ -193,8 +193,9 @@ Partial Public Class uCleringTransactions
             ' The second ceiling comes from the authoriser's own passing level, for the same
             ' grade, currency and CrDr.
             Success = oPLevel.GetRecord(lngUsersPLevel, lngBranchGrade, mvarCurrencyCode)
-            If Me.Amount > CDec(oPLevel.PassingLimit(CShort(Me.CrDr))) Then
-                ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), CDec(oPLevel.PassingLimit(CShort(Me.CrDr)))) & "|"
+            Dim decPassingLimit As Decimal = CDec(oPLevel.PassingLimit(CShort(Me.CrDr)))
+            If Me.Amount > decPassingLimit Then
+                ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0266"), decPassingLimit) & "|"
                 PassTrn = False
                 GoTo ErrorLine
             End If
