@@ -874,43 +874,36 @@ Public Class bPrtDetails
                 End If
 
                 mSql = mSql & " and b.Glacno=" & MAcno & " And  b.Code=" & myGSHead & "  And c.Code =" & myGHead & ""
-                ' On the working date the second half repeats the first against
-                ' Clearingtransactions, and Union All keeps every row from both halves. On any
-                ' other date both halves would read Monthlytransactions, so the second is empty.
-                mSql += " Union All "
-
-                mSql = mSql & "select b.GLacno,b.code as SubCode,c.code as HeadCode, b.descr as SubHeadDesc, " & _
-                       " c.discription as Head,d.PartyName as Partyname, " & _
-                       " d.refdescr,e.Amount,e.VoucherNumber, " & _
-                       " case when e.type in(1,4) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end cash, " & _
-                       " case when e.type in (2,5) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end Clearing, " & _
-                       " case when e.type in (3,6) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end Transfer, " & _
-                       " e.trndate, e.particulars,d.RefNo," & _
-                       " AC.CurrencyCode " & _
-                       " from governmentsubhead b,Governmenthead c,trnGovernment d, Accounts AC, "
-                ' following condition checks for DailyTransaction or Monthly table
+                ' On the working date only, a second half repeats the first against
+                ' Clearingtransactions, and Union All keeps every row from both halves.
                 If myDate = mWorkingDt Then
+                    mSql += " Union All "
+
+                    mSql = mSql & "select b.GLacno,b.code as SubCode,c.code as HeadCode, b.descr as SubHeadDesc, " & _
+                           " c.discription as Head,d.PartyName as Partyname, " & _
+                           " d.refdescr,e.Amount,e.VoucherNumber, " & _
+                           " case when e.type in(1,4) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end cash, " & _
+                           " case when e.type in (2,5) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end Clearing, " & _
+                           " case when e.type in (3,6) then " & rsTrans.GetIsNullForSQL & "(e.amount,0) end Transfer, " & _
+                           " e.trndate, e.particulars,d.RefNo," & _
+                           " AC.CurrencyCode " & _
+                           " from governmentsubhead b,Governmenthead c,trnGovernment d, Accounts AC, "
                     mSql += " Clearingtransactions e "
-                Else
-                    mSql += " Monthlytransactions e "
-                End If
 
-                mSql = mSql & " Where AC.AcNo = e.AcNo and b.HeadCode = c.Code And b.GLAcNo = d.Acno And b.GLAcNo = e.Acno " & _
-                       " and d.auto=e.auto and d.branchcode=e.branchcode " & _
-                       " and e.status=0 and e.authorised=1 and e.type<26 " & _
-                       " and e.trndate='" & rsTrans.GetDateStringForSQL(myDate, False) & "'"
+                    mSql = mSql & " Where AC.AcNo = e.AcNo and b.HeadCode = c.Code And b.GLAcNo = d.Acno And b.GLAcNo = e.Acno " & _
+                           " and d.auto=e.auto and d.branchcode=e.branchcode " & _
+                           " and e.status=0 and e.authorised=1 and e.type<26 " & _
+                           " and e.trndate='" & rsTrans.GetDateStringForSQL(myDate, False) & "'"
 
-                If myType = mGovtRptType.gvtReceive Then
-                    mSql = mSql & " and e.crdr<4 and e.branchcode=" & mBranchID & ""
-                ElseIf myType = mGovtRptType.gvtPayment Then
-                    mSql = mSql & " and e.crdr>3 and e.branchcode=" & mBranchID & ""
-                Else
-                    mSql = mSql & " and e.branchcode=" & mBranchID & ""
-                End If
+                    If myType = mGovtRptType.gvtReceive Then
+                        mSql = mSql & " and e.crdr<4 and e.branchcode=" & mBranchID & ""
+                    ElseIf myType = mGovtRptType.gvtPayment Then
+                        mSql = mSql & " and e.crdr>3 and e.branchcode=" & mBranchID & ""
+                    Else
+                        mSql = mSql & " and e.branchcode=" & mBranchID & ""
+                    End If
 
-                mSql = mSql & " and b.Glacno=" & MAcno & " And  b.Code=" & myGSHead & "  And c.Code =" & myGHead
-                If myDate <> mWorkingDt Then
-                    mSql = mSql & " and 1=0"
+                    mSql = mSql & " and b.Glacno=" & MAcno & " And  b.Code=" & myGSHead & "  And c.Code =" & myGHead
                 End If
 
             ElseIf mRep = mGovtReportOptions.gvtSummary Then   ' for summary 
