@@ -569,7 +569,7 @@ Partial Public Class bRemitBrParameters
             If rsMain Is Nothing Or UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' Reloads using the current BranchCode, RemitType and AccountCode as the key. In
                 ' new mode, no row is expected to exist for that key.
-                rsMain = New CBSData.dRemitBrParameters().GetRecord(BranchCode, RemitType, AccountCode, Nothing)
+                rsMain = objData.GetRecord(BranchCode, RemitType, AccountCode, Nothing)
             End If
 
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
