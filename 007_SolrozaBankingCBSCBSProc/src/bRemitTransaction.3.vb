@@ -342,6 +342,7 @@ Partial Public Class bRemitTransaction
                         fMarkDDLost = False
                         Exit Function
                     End If
+                    .Status = 0
                     If RejectEntry = True Then
                         If OperationType = EnumClass.RemitTransOperationType.DDPaidInventory Or OperationType = EnumClass.RemitTransOperationType.BCPOPaidInventory Then
                             .Status = 9
@@ -368,7 +369,6 @@ Partial Public Class bRemitTransaction
                 .SUBTRCODE = DDBC
                 .Favouring = Me.Favouring
                 .BranchCode = Me.BranchCode
-                If Not (RejectEntry = True And (OperationType = EnumClass.RemitTransOperationType.DDPaidInventory Or OperationType = EnumClass.RemitTransOperationType.BCPOPaidInventory)) Then .Status = 0
                 .Remark1 = ""
                 .Remark2 = ""
                 ' Each operation fills a different audit field. Found uses the reversal
