@@ -443,13 +443,6 @@ Public Class bRiskCategoryParameters
                             Else
                                 ' Base types not listed here use the stored amounts as they stand.
                                 Select Case rsAccount.Rows(0).Item("basetype")
-                                    Case BaseTypeEnum.Term_Deposits, BaseTypeEnum.Saving_Bank_Current
-                                        DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
-                                        DrMRiskAmt = bizRiskCategoryParameters.DrMediumRiskAmount
-                                        DrLRiskAmt = bizRiskCategoryParameters.DrLowRiskAmount
-                                        CrHRiskAmt = bizRiskCategoryParameters.CrHighRiskAmount
-                                        CrMRiskAmt = bizRiskCategoryParameters.CrMediumRiskAmount
-                                        CrLRiskAmt = bizRiskCategoryParameters.CrLowRiskAmount
                                     Case BaseTypeEnum.OD_CC_LOAN
                                         Dim limitAmt As Decimal = 0
                                         Dim dLimit As New dLimitAccount

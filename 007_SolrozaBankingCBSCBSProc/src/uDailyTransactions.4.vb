@@ -664,17 +664,6 @@ Partial Public Class uDailyTransactions
                                                 curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
                                             Else
                                                 Select Case rsAccount.Rows(0).Item("basetype")
-                                                    Case BaseTypeEnum.Businessman, BaseTypeEnum.SSI_ACCOUNT
-
-                                                        curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
-                                                        curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
-                                                        curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount
-
-
-                                                        curHighRiskCreditAmt = objRiskPara.CrHighRiskAmount
-                                                        curMediumRiskCreditAmt = objRiskPara.CrMediumRiskAmount
-                                                        curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
-
                                                     Case BaseTypeEnum.NRIs
                                                         Dim LimitAmount As Decimal = 0
                                                         Dim ObjLimitAccount As New dLimitAccount()

@@ -103,13 +103,6 @@ Partial Public Class uDailyTransactions
                                         crlow = RCP.CrLowRiskAmount
                                     Else
                                         Select Case drTrn.Item("basetype")
-                                            Case BaseTypeEnum.SBAc, BaseTypeEnum.StaffSBAc
-                                                drhigh = RCP.DrHighRiskAmount
-                                                drmed = RCP.DrMediumRiskAmount
-                                                drlow = RCP.DrLowRiskAmount
-                                                crhigh = RCP.CrHighRiskAmount
-                                                crmed = RCP.CrMediumRiskAmount
-                                                crlow = RCP.CrLowRiskAmount
                                             Case BaseTypeEnum.CCAc
                                                 Dim mlimitamount As Decimal = 0
                                                 Dim dblimit As New dLimitAccount
