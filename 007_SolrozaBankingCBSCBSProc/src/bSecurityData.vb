@@ -270,7 +270,7 @@ Public Class bSecurityData : Inherits BusinessCommon
     Public Function GetList(ByVal pAcNo As Double, ByVal pLimitNumber As Short) As DataTable
         Try
             Dim objData As dSecurityData
-            Dim rsMain As New DataTable
+            Dim rsMain As DataTable
             objData = New dSecurityData
             rsMain = objData.GetList(pAcNo, pLimitNumber)
             If rsMain.Rows.Count <> 0 Then
