@@ -539,85 +539,81 @@ Public Class bSecurityMaster
                 lComments = "SecurityMaster"
                 ' An error while comparing or logging a field stops the remaining fields. The
                 ' error is raised to the caller.
-                Try
-                    'Customer No
-                    If IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, (.Rows(0)("CustomerNo"))) <> Me.CustomerNo Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "CustomerNo", IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, .Rows(0)("CustomerNo")), "Old Residence CustomerNo:" & IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, .Rows(0)("CustomerNo")), Me.CustomerNo, "New Residence CustomerNo:" & Me.CustomerNo, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'BranchCode
-                    If IIf(IsDBNull(.Rows(0)("BranchCode")), 0, (.Rows(0)("BranchCode"))) <> Me.BranchCode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "BranchCode", IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode")), "Old Residence BranchCode:" & IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode")), Me.BranchCode, "New Residence BranchCode:" & Me.BranchCode, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'SecurityBaseCode
-                    If IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, (.Rows(0)("SecurityBaseCode"))) <> Me.SecurityBaseCode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityBaseCode", IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, .Rows(0)("SecurityBaseCode")), "Old Residence SecurityBaseCode:" & IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, .Rows(0)("SecurityBaseCode")), CStr(Me.SecurityBaseCode), "New Residence SecurityBaseCode:" & CStr(Me.SecurityBaseCode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'SecurityId
-                    If IIf(IsDBNull(.Rows(0)("SecurityId")), 0, (.Rows(0)("SecurityId"))) <> Me.SecurityId Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityId", IIf(IsDBNull(.Rows(0)("SecurityId")), 0, .Rows(0)("SecurityId")), "Old Residence SecurityId:" & IIf(IsDBNull(.Rows(0)("SecurityId")), 0, .Rows(0)("SecurityId")), CStr(Me.SecurityId), "New Residence SecurityId:" & CStr(Me.SecurityId), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'SecurityAmount
-                    If IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, (.Rows(0)("SecurityAmount"))) <> Me.SecurityAmount Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityAmount", IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, .Rows(0)("SecurityAmount")), "Old Residence SecurityAmount:" & IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, .Rows(0)("SecurityAmount")), CStr(Me.SecurityAmount), "New Residence SecurityAmount:" & Me.SecurityAmount, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'UsedAmount
-                    If IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, (.Rows(0)("UsedAmount"))) <> Me.UsedAmount Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "UsedAmount", IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, .Rows(0)("UsedAmount")), "Old Residence UsedAmount:" & IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, .Rows(0)("UsedAmount")), CStr(Me.UsedAmount), "New Residence UsedAmount:" & Me.UsedAmount, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'EntryOpr
-                    If IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, (.Rows(0)("EntryOpr"))) <> Me.EntryOpr Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryOpr", IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, .Rows(0)("EntryOpr")), "Old Residence EntryOpr:" & IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, .Rows(0)("EntryOpr")), CStr(Me.EntryOpr), "New Residence EntryOpr:" & CStr(Me.EntryOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'EntrySpr
-                    If IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, (.Rows(0)("EntrySpr"))) <> Me.EntrySpr Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntrySpr", IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), "Old Residence EntrySpr:" & IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), CStr(Me.EntrySpr), "New Residence EntrySpr:" & CStr(Me.EntrySpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'EntryNode
-                    If IIf(IsDBNull(.Rows(0)("EntryNode")), 0, (.Rows(0)("EntryNode"))) <> Me.EntryNode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryNode", IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), "Old Residence EntryNode:" & IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), CStr(Me.EntryNode), "New Residence EntryNode:" & CStr(Me.EntryNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'EntryTime
-                    If (.Rows(0)("EntryTime") & "") <> (Me.EntryTime & "") Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryTime", IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), "Old Residence EntryTime:" & IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), Me.EntryTime & "", "New Residence EntryTime:" & Me.EntryTime, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'Status
-                    If IIf(IsDBNull(.Rows(0)("Status")), 0, (.Rows(0)("Status"))) <> Me.Status Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Status", IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), "Old Residence Status:" & IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), CStr(Me.Status), "New Residence Status:" & CStr(Me.Status), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'Authorised
-                    If IIf(IsDBNull(.Rows(0)("Authorised")), 0, (.Rows(0)("Authorised"))) <> Me.Authorised Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Authorised", IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), "Old Residence Authorised:" & IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), CStr(Me.Authorised), "New Residence Authorised:" & CStr(Me.Authorised), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'AllotmentOpr
-                    If IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, (.Rows(0)("AllotmentOpr"))) <> Me.AllotmentOpr Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentOpr", IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), "Old Residence AllotmentOpr:" & IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), CStr(Me.AllotmentOpr), "New Residence AllotmentOpr:" & CStr(Me.AllotmentOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'AllotmentNode
-                    If IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, (.Rows(0)("AllotmentNode"))) <> Me.AllotmentNode Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentNode", IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), "Old Residence AllotmentNode:" & IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), CStr(Me.AllotmentNode), "New Residence AllotmentNode:" & CStr(Me.AllotmentNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                    'MortgageNo
-                    If IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, (.Rows(0)("MortgageNo"))) <> Me.MortgageNo Then
-                        lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "MortgageNo", IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), "Old Residence MortgageNo:" & IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), CStr(Me.MortgageNo), "New Residence MortgageNo:" & CStr(Me.MortgageNo), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
-                        lRowchange = True
-                    End If
-                Catch ex As Exception
-                    Throw
-                End Try
+                'Customer No
+                If IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, (.Rows(0)("CustomerNo"))) <> Me.CustomerNo Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "CustomerNo", IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, .Rows(0)("CustomerNo")), "Old Residence CustomerNo:" & IIf(IsDBNull(.Rows(0)("CustomerNo")), 0, .Rows(0)("CustomerNo")), Me.CustomerNo, "New Residence CustomerNo:" & Me.CustomerNo, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'BranchCode
+                If IIf(IsDBNull(.Rows(0)("BranchCode")), 0, (.Rows(0)("BranchCode"))) <> Me.BranchCode Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "BranchCode", IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode")), "Old Residence BranchCode:" & IIf(IsDBNull(.Rows(0)("BranchCode")), 0, .Rows(0)("BranchCode")), Me.BranchCode, "New Residence BranchCode:" & Me.BranchCode, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'SecurityBaseCode
+                If IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, (.Rows(0)("SecurityBaseCode"))) <> Me.SecurityBaseCode Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityBaseCode", IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, .Rows(0)("SecurityBaseCode")), "Old Residence SecurityBaseCode:" & IIf(IsDBNull(.Rows(0)("SecurityBaseCode")), 0, .Rows(0)("SecurityBaseCode")), CStr(Me.SecurityBaseCode), "New Residence SecurityBaseCode:" & CStr(Me.SecurityBaseCode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'SecurityId
+                If IIf(IsDBNull(.Rows(0)("SecurityId")), 0, (.Rows(0)("SecurityId"))) <> Me.SecurityId Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityId", IIf(IsDBNull(.Rows(0)("SecurityId")), 0, .Rows(0)("SecurityId")), "Old Residence SecurityId:" & IIf(IsDBNull(.Rows(0)("SecurityId")), 0, .Rows(0)("SecurityId")), CStr(Me.SecurityId), "New Residence SecurityId:" & CStr(Me.SecurityId), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'SecurityAmount
+                If IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, (.Rows(0)("SecurityAmount"))) <> Me.SecurityAmount Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "SecurityAmount", IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, .Rows(0)("SecurityAmount")), "Old Residence SecurityAmount:" & IIf(IsDBNull(.Rows(0)("SecurityAmount")), 0, .Rows(0)("SecurityAmount")), CStr(Me.SecurityAmount), "New Residence SecurityAmount:" & Me.SecurityAmount, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'UsedAmount
+                If IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, (.Rows(0)("UsedAmount"))) <> Me.UsedAmount Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "UsedAmount", IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, .Rows(0)("UsedAmount")), "Old Residence UsedAmount:" & IIf(IsDBNull(.Rows(0)("UsedAmount")), 0, .Rows(0)("UsedAmount")), CStr(Me.UsedAmount), "New Residence UsedAmount:" & Me.UsedAmount, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'EntryOpr
+                If IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, (.Rows(0)("EntryOpr"))) <> Me.EntryOpr Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryOpr", IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, .Rows(0)("EntryOpr")), "Old Residence EntryOpr:" & IIf(IsDBNull(.Rows(0)("EntryOpr")), 0, .Rows(0)("EntryOpr")), CStr(Me.EntryOpr), "New Residence EntryOpr:" & CStr(Me.EntryOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'EntrySpr
+                If IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, (.Rows(0)("EntrySpr"))) <> Me.EntrySpr Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntrySpr", IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), "Old Residence EntrySpr:" & IIf(IsDBNull(.Rows(0)("EntrySpr")), 0, .Rows(0)("EntrySpr")), CStr(Me.EntrySpr), "New Residence EntrySpr:" & CStr(Me.EntrySpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'EntryNode
+                If IIf(IsDBNull(.Rows(0)("EntryNode")), 0, (.Rows(0)("EntryNode"))) <> Me.EntryNode Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryNode", IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), "Old Residence EntryNode:" & IIf(IsDBNull(.Rows(0)("EntryNode")), 0, .Rows(0)("EntryNode")), CStr(Me.EntryNode), "New Residence EntryNode:" & CStr(Me.EntryNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'EntryTime
+                If (.Rows(0)("EntryTime") & "") <> (Me.EntryTime & "") Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "EntryTime", IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), "Old Residence EntryTime:" & IIf(IsDBNull(.Rows(0)("EntryTime")), "", .Rows(0)("EntryTime")), Me.EntryTime & "", "New Residence EntryTime:" & Me.EntryTime, Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'Status
+                If IIf(IsDBNull(.Rows(0)("Status")), 0, (.Rows(0)("Status"))) <> Me.Status Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Status", IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), "Old Residence Status:" & IIf(IsDBNull(.Rows(0)("Status")), 0, .Rows(0)("Status")), CStr(Me.Status), "New Residence Status:" & CStr(Me.Status), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'Authorised
+                If IIf(IsDBNull(.Rows(0)("Authorised")), 0, (.Rows(0)("Authorised"))) <> Me.Authorised Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "Authorised", IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), "Old Residence Authorised:" & IIf(IsDBNull(.Rows(0)("Authorised")), 0, .Rows(0)("Authorised")), CStr(Me.Authorised), "New Residence Authorised:" & CStr(Me.Authorised), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'AllotmentOpr
+                If IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, (.Rows(0)("AllotmentOpr"))) <> Me.AllotmentOpr Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentOpr", IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), "Old Residence AllotmentOpr:" & IIf(IsDBNull(.Rows(0)("AllotmentOpr")), 0, .Rows(0)("AllotmentOpr")), CStr(Me.AllotmentOpr), "New Residence AllotmentOpr:" & CStr(Me.AllotmentOpr), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'AllotmentNode
+                If IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, (.Rows(0)("AllotmentNode"))) <> Me.AllotmentNode Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "AllotmentNode", IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), "Old Residence AllotmentNode:" & IIf(IsDBNull(.Rows(0)("AllotmentNode")), 0, .Rows(0)("AllotmentNode")), CStr(Me.AllotmentNode), "New Residence AllotmentNode:" & CStr(Me.AllotmentNode), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
+                'MortgageNo
+                If IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, (.Rows(0)("MortgageNo"))) <> Me.MortgageNo Then
+                    lChangeHist.AddChanges(Me.BranchCode, lBatchId, lComments, "MortgageNo", IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), "Old Residence MortgageNo:" & IIf(IsDBNull(.Rows(0)("MortgageNo")), 0, .Rows(0)("MortgageNo")), CStr(Me.MortgageNo), "New Residence MortgageNo:" & CStr(Me.MortgageNo), Me.SecurityId, 0, lBnkparams.WorkingDate, Me.EntryOpr, 0, 0, 0, DBNull.Value, Me.SecurityId)
+                    lRowchange = True
+                End If
             End With
 
             Return lRowchange
