@@ -355,20 +355,9 @@ Partial Public Class bStandingInstruction
                             strEventMsg = String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg1380"), rowSI("Code")) & "|"
                             RaiseEvent StandingInstructionsEvent(strEventMsg)
 
-                            bDailyTrans.InitTrn()
-                            bDailyTrans.TransactionCode = 0                 '0 for New Trn
-                            bDailyTrans.TrnDate = WorkingDate
-                            bDailyTrans.Authorised = AuthorisedEnum.Authorised
-                            bDailyTrans.AuthorisationTime = Now()
-                            bDailyTrans.AuthorisationNode = NodeID
-                            bDailyTrans.EntryNode = NodeID
-                            bDailyTrans.OperatorID = UserId
-                            bDailyTrans.Supervisor = UserId
+                            InitSIDailyTrn(bDailyTrans, WorkingDate, NodeID, UserId)
                             bDailyTrans.TrnType = TransactionTypeEnum.Transfer
-                            bDailyTrans.SystemGenerated = 1
-                            bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
                             bDailyTrans.BranchCode = rowSI("BranchCode")
-                            bDailyTrans.TrnProcessType = TransProcessEnum.SI
                             If BaseType = BaseTypeEnum.Deposit And bDailyTrans.Accounts.AccountType.SchemeNature = "D" Then
                                 bDailyTrans.VoucherType = VoucherTypesEnum.vtfDPositSubstitution
                             Else
@@ -796,18 +785,7 @@ GoForNextBlock:
                     ' the charge PL account is found. It posts both the debit-account leg and the
                     ' PL leg.
                     If (Not IsDBNull(rowSI("UnExecutionChg")) AndAlso rowSI("UnExecutionChg") <> 0) And plAcNoForSICharges <> 0 Then
-                        bDailyTrans.InitTrn()
-                        bDailyTrans.TransactionCode = 0
-                        bDailyTrans.TrnDate = WorkingDate
-                        bDailyTrans.Authorised = AuthorisedEnum.Authorised
-                        bDailyTrans.AuthorisationTime = Now()
-                        bDailyTrans.AuthorisationNode = NodeID
-                        bDailyTrans.EntryNode = NodeID
-                        bDailyTrans.OperatorID = UserId
-                        bDailyTrans.Supervisor = UserId
-                        bDailyTrans.SystemGenerated = 1
-                        bDailyTrans.VoucherTakenFrom = ModuleTypesEnum.SI
-                        bDailyTrans.TrnProcessType = TransProcessEnum.SI
+                        InitSIDailyTrn(bDailyTrans, WorkingDate, NodeID, UserId)
                         If bDailyTrans.Accounts.GetRecord(plAcNoForSICharges, Nothing, 0, 0, True, True) Then
                             bDailyTrans.Amount = rowSI("UnExecutionChg")
                             bDailyTrans.AcNo = rowSI("DebitAcno")

@@ -359,23 +359,10 @@ Partial Public Class bStandingInstruction
                             ' This object is reused for every leg of this SI and for the following
                             ' SIs. Fields set from here to the debit insert carry into every later
                             ' leg, and each later leg overwrites only the fields that differ.
-                            objDailyTransactions.InitTrn()
+                            InitSIDailyTrn(objDailyTransactions, ThisDate, NodeID, UserId)
                             objDailyTransactions.FundsTrf = 0
-                            objDailyTransactions.TransactionCode = 0
-                            objDailyTransactions.TrnDate = ThisDate
-                            objDailyTransactions.Authorised = AuthorisedEnum.Authorised
-                            objDailyTransactions.AuthorisationTime = Now
-                            objDailyTransactions.AuthorisationNode = NodeID
-                            objDailyTransactions.EntryNode = NodeID
-                            objDailyTransactions.OperatorID = UserId
-                            objDailyTransactions.Supervisor = UserId
                             objDailyTransactions.TrnType = TransactionTypeEnum.Withdrawal
-                            objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
-
-                            objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
-
                             objDailyTransactions.BranchCode = oRow("BranchCode")
-                            objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
 
                             ' Accounts is reloaded with the debit account because the credit-side
                             ' checks above left the credit account loaded in it.
@@ -859,19 +846,8 @@ EndLoop:
                     If Not (IsDBNull(oRow("UnExecutionChg"))) AndAlso oRow("UnExecutionChg") <> 0 And intBMAcntNoExec <> 0 Then
                         ' The customer is debited first and the unexecution-charge account is
                         ' credited second. Each leg posts only if its account loads.
-                        objDailyTransactions.InitTrn()
+                        InitSIDailyTrn(objDailyTransactions, ThisDate, NodeID, UserId)
                         objDailyTransactions.FundsTrf = 0
-                        objDailyTransactions.TransactionCode = 0
-                        objDailyTransactions.TrnDate = ThisDate
-                        objDailyTransactions.Authorised = AuthorisedEnum.Authorised
-                        objDailyTransactions.AuthorisationTime = Now
-                        objDailyTransactions.AuthorisationNode = NodeID
-                        objDailyTransactions.EntryNode = NodeID
-                        objDailyTransactions.OperatorID = UserId
-                        objDailyTransactions.Supervisor = UserId
-                        objDailyTransactions.SystemGenerated = SystemGeneratedEnum.SystemGenerated
-                        objDailyTransactions.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
-                        objDailyTransactions.TrnProcessType = EnumClass.TransProcessEnum.SI
                         If objDailyTransactions.Accounts.GetRecord(oRow("DebitAcno"), Nothing, 0, 0, True, True) Then
                             objDailyTransactions.Amount = oRow("UnExecutionChg")
                             objDailyTransactions.AcNo = oRow("DebitAcno")
@@ -946,5 +922,20 @@ EndLoop:
             Throw LANVOVEXError(ex, "siExecute", gModuleName)
         End Try
     End Function
+
+    Private Sub InitSIDailyTrn(ByVal pDailyTrn As bDailyTransactions, ByVal pTrnDate As Object, ByVal pNodeID As Integer, ByVal pUserId As Integer)
+        pDailyTrn.InitTrn()
+        pDailyTrn.TransactionCode = 0                 '0 for New Trn
+        pDailyTrn.TrnDate = pTrnDate
+        pDailyTrn.Authorised = AuthorisedEnum.Authorised
+        pDailyTrn.AuthorisationTime = Now
+        pDailyTrn.AuthorisationNode = pNodeID
+        pDailyTrn.EntryNode = pNodeID
+        pDailyTrn.OperatorID = pUserId
+        pDailyTrn.Supervisor = pUserId
+        pDailyTrn.SystemGenerated = SystemGeneratedEnum.SystemGenerated
+        pDailyTrn.VoucherTakenFrom = EnumClass.ModuleTypesEnum.SI
+        pDailyTrn.TrnProcessType = EnumClass.TransProcessEnum.SI
+    End Sub
 
 End Class
