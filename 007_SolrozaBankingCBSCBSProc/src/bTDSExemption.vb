@@ -427,16 +427,9 @@ Public Class bTDSExemption
                     IsValidForExemption = False
                 ElseIf rsTDSExemption Is Nothing Then
                 ElseIf rsTDSExemption.Rows.Count > 0 Then
-                    If IsDBNull(rsTDSExemption.Rows(0)("Status")) Then
+                    If IsDBNull(rsTDSExemption.Rows(0)("Status")) OrElse rsTDSExemption.Rows(0)("Status") <> LoanAppSanctionStatus.ApplInactive Then
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0197") & "|"
                         IsValidForExemption = False
-                    Else
-                        If rsTDSExemption.Rows(0)("Status") = LoanAppSanctionStatus.ApplInactive Then
-
-                        Else
-                            ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource2, "Msg0197") & "|"
-                            IsValidForExemption = False
-                        End If
                     End If
                 End If
             Else
