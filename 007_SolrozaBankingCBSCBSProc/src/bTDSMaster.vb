@@ -1052,11 +1052,7 @@ Public Class bTDSMaster
             ' PaymentMode 2 selects the bank cheque posting path. The posting runs before
             ' InsUpdForGov so DailyAuto already holds the new voucher number when the master rows
             ' are updated. When the posting fails, nothing is recorded.
-            If PaymentMode = 2 Then
-                If PostAcEntryforTDSGovPay(True) = False Then Return False
-            Else
-                If PostAcEntryforTDSGovPay(False) = False Then Return False
-            End If
+            If Not PostAcEntryforTDSGovPay(PaymentMode = 2) Then Return False
             InsUpdPayToGov = objData.InsUpdForGov(pStartDate, pEndDate, PaymentDate, PaymentBank, PaymentBranch, _
                                                   PaymentRemark, PaymentOperator, DailyAuto, GovPayNode, PaymentMode, branchCode)
         Catch ex As Exception
@@ -1486,16 +1482,11 @@ ProcExit:
 
                     ' When IsValid is False nothing is inserted and the function returns False
                     ' before the credit leg.
-                    If .IsValid Then
-                        If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                            pAuto = .TrnAuto
-                            DailyAuto = .TrnAuto
-                            pScrollID = .ScrollID
-                            pCount = .TDBatchNumber
-                        Else
-                            PostAcEntryforTDSGovPay = False
-                            Exit Function
-                        End If
+                    If .IsValid AndAlso .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        pAuto = .TrnAuto
+                        DailyAuto = .TrnAuto
+                        pScrollID = .ScrollID
+                        pCount = .TDBatchNumber
                     Else
                         PostAcEntryforTDSGovPay = False
                         Exit Function
