@@ -425,16 +425,12 @@ Public Class bTrnVatPayment
 
                     ' When IsValid fails, nothing is inserted here and the function returns False
                     ' before the account entry.
-                    If .IsValid() = True Then
-                        If .InsertUpdateRecord(DataUpdateEnum.Insert) = True Then
-                            lgTrnauto = .TrnAuto
-                            ' DailyAuto is later passed to InsUpdForGov, which links the
-                            ' government payment record to this transaction.
-                            Me.DailyAuto = .TrnAuto
-                            lgDailyScrollID = .ScrollID
-                        Else
-                            Return False
-                        End If
+                    If .IsValid() AndAlso .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        lgTrnauto = .TrnAuto
+                        ' DailyAuto is later passed to InsUpdForGov, which links the
+                        ' government payment record to this transaction.
+                        Me.DailyAuto = .TrnAuto
+                        lgDailyScrollID = .ScrollID
                     Else
                         Return False
                     End If
@@ -493,11 +489,7 @@ Public Class bTrnVatPayment
 
             ' PaymentMode 2 selects the BCPO path, which posts with the debit entry and the
             ' GovtChallan transaction type.
-            If Me.PaymentMode = 2 Then
-                If Me.PostAcEntryforVATGovPay(True) = False Then Return False
-            Else
-                If Me.PostAcEntryforVATGovPay(False) = False Then Return False
-            End If
+            If Not Me.PostAcEntryforVATGovPay(Me.PaymentMode = 2) Then Return False
 
             ' This call runs only when PostAcEntryforVATGovPay succeeded.
             Return lgData.InsUpdForGov(pStartDate, pEndDate, Me.PaymentDate, Me.PaymentBank, _

@@ -151,8 +151,6 @@ Partial Public Class uDailyTransactions
 
                     lngOperator = mvarOperator
 
-                    intBaseType = Me.gBaseType(mvarAcNo)
-
                     strCurr = gAcCurrency(mvarAcNo)
 
                     mvarCurrencyCode = strCurr
@@ -161,8 +159,6 @@ Partial Public Class uDailyTransactions
 
                 End If
             Else
-
-                intBaseType = Me.gBaseType(mvarAcNo)
 
                 ' On update, the stored amount (0 when null) is kept in OldTrnAmount; on
                 ' insert it is 0.
@@ -668,17 +664,6 @@ Partial Public Class uDailyTransactions
                                                 curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
                                             Else
                                                 Select Case rsAccount.Rows(0).Item("basetype")
-                                                    Case BaseTypeEnum.Businessman, BaseTypeEnum.SSI_ACCOUNT
-
-                                                        curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
-                                                        curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
-                                                        curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount
-
-
-                                                        curHighRiskCreditAmt = objRiskPara.CrHighRiskAmount
-                                                        curMediumRiskCreditAmt = objRiskPara.CrMediumRiskAmount
-                                                        curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
-
                                                     Case BaseTypeEnum.NRIs
                                                         Dim LimitAmount As Decimal = 0
                                                         Dim ObjLimitAccount As New dLimitAccount()
