@@ -102,6 +102,7 @@ Partial Public Class ClsReport2
             ' template.
             If Not (ds.Rows.Count >= 1) Then
                 blndata = False
+                If mReportOpen Then clschk.m_Report.Close()
                 getmaillist = Nothing
                 Exit Function
             End If
@@ -202,6 +203,7 @@ Partial Public Class ClsReport2
                     ' must check the flag before showing the report.
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -253,6 +255,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -297,6 +300,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -344,6 +348,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -386,6 +391,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -427,6 +433,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
@@ -468,6 +475,7 @@ Partial Public Class ClsReport2
 
                     If ds.Rows.Count <= 0 Then
                         blndata = False
+                        clschk.m_Report.Close()
                         GetSecurityLoan = Nothing
                         Exit Function
                     End If
