@@ -488,10 +488,10 @@ Partial Public Class ClsReport2
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' The Oracle table is a real table, so its name has to differ between
                     ' concurrent runs. The name joins a 12-hour time, a random number from 0 to
-                    ' 999 and the terminal id. For example, 14:25:30 with a random value of 417 on
-                    ' terminal 12 gives "Acc02253041712". Because "hh" is a 12-hour format,
-                    ' 02:25:30 and 14:25:30 give the same time part.
-                    strSecondTable = "Acc" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
+                    ' 999 and, after an underscore, the terminal id. For example, 14:25:30 with a
+                    ' random value of 417 on terminal 12 gives "Acc022530417_12". Because "hh" is a
+                    ' 12-hour format, 02:25:30 and 14:25:30 give the same time part.
+                    strSecondTable = "Acc" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & "_" & terminalid
                     ' CREATE TABLE fails if the name already exists, so any leftover table with
                     ' this name is removed first.
                     DropTableExist(strSecondTable, True)
@@ -572,7 +572,7 @@ Partial Public Class ClsReport2
                 ' name is dropped before creation and again in the Finally block.
                 If DBType = DataBaseTypeEnum.Oracle Then
                     strQuery = "create table " & strSecondTable & " AS select " _
-                     & " accountmaster.acno, accounttype.basetype, accounttype.alphacode, accountmaster.acno - (accountmaster.acno / 10000000) * 10000000 as macno, accounts.openingdate as opendate, " _
+                     & " accountmaster.acno, accounttype.basetype, accounttype.alphacode, accountmaster.acno - trunc(accountmaster.acno / 10000000) * 10000000 as macno, accounts.openingdate as opendate, " _
                      & " accounts.customernumber as custno, accounts.name, accounts.ledger, accountstatus.descr as statusdesc, operationmode.descr as opmodedesc, " _
                      & " classification.descr as classdesc, segment.descr as segmentdesc, freezingind.descr as freezinginddesc, ratemaster.creditrate as intratecr, " _
                      & " ratemaster.effectivedate as efdatecr, ratemaster.debitrate1 as intratedr , ratemaster.effectivedate as efdatedr, ratemaster.penalrate, " _
