@@ -473,7 +473,7 @@ Partial Public Class ClsReport2
                         Cmd = New OracleCommand
                         Cmd.Parameters.Add("P_BranchCode", OracleType.Number).Value = mBranchCode
                         Cmd.Parameters.Add("p_mvrReportFor", OracleType.DateTime).Value = mvrReportFor
-                        Cmd.Parameters.Add("p_mIntTableCode", OracleType.Number).Value = mBranchCode
+                        Cmd.Parameters.Add("p_mIntTableCode", OracleType.Number).Value = mIntTableCode
                         Cmd.Parameters.Add("P_TOBranchCode", OracleType.Number).Value = mToBrCode
                         Cmd.Parameters.Add("io_cv1", OracleType.Cursor).Direction = ParameterDirection.Output
                         mOpendepList = OpenDataTableWithSP_Oracle("VSTL_REPEXCPDepositACCorr", Cmd, 0)
@@ -1072,7 +1072,7 @@ Partial Public Class ClsReport2
 
                     myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
                 blndata = True
@@ -1134,7 +1134,7 @@ Partial Public Class ClsReport2
 
 
                 Catch ex As Exception
-
+                    Throw
                 End Try
 
                 blndata = True
