@@ -37,19 +37,19 @@ Partial Public Class ClsReport2
                     & " (" & GetIsNullForSQL() & "(sum(f.ClosingBalance),0)/10000000) as OpBalance," _
                     & " (" & GetIsNullForSQL() & "((select  sum(amount)" & _
                     "    from dailytransactions" & _
-                    " where   type<26 and authorised =1 and " & GetIsNullForSQL() & "(status,0) =0 and dailytransactions.AcType = t.Code " _
+                    " where   type<26 and authorised =1 and " & GetIsNullForSQL() & "(status,0) =0 and dailytransactions.AcType = t.Code and dailytransactions.BranchCode = at.BranchCode " _
                     & " and crdr > 3  ),0)/10000000)  as Debit," _
                     & " (" & GetIsNullForSQL() & "((select  sum(amount)" & _
                     "   from dailytransactions" _
-                    & " where type<26 and authorised =1   and  " & GetIsNullForSQL() & "(status,0) =0 and dailytransactions.AcType = t.Code" & _
+                    & " where type<26 and authorised =1   and  " & GetIsNullForSQL() & "(status,0) =0 and dailytransactions.AcType = t.Code and dailytransactions.BranchCode = at.BranchCode" & _
                     " and crdr < 4  ),0)/10000000) as Credit ,  " _
                     & " " & GetIsNullForSQL() & "((select  Count(amount)" & _
                     " from dailytransactions" & _
-                    " where  type<26 and authorised =1 and  dailytransactions.AcType = t.Code and " & GetIsNullForSQL() & "(status,0) =0 ),0)  as CountRecord from " _
+                    " where  type<26 and authorised =1 and  dailytransactions.AcType = t.Code and dailytransactions.BranchCode = at.BranchCode and " & GetIsNullForSQL() & "(status,0) =0 ),0)  as CountRecord from " _
                     & " AccountTypeBranchParameters at, accounttype t" &
                     " left outer join " _
                     & " (Select scheme, sum(Depositamount) as ClosingBalance from depositmaster where (" & GetIsNullForSQL() & "(status,0) <> 9  or (" & GetIsNullForSQL() & "(status,0) = 9 and closingdate = '" & GetDateStringForSQL(mvrReportFor, False) & "')) " _
-                    & " and depositDate < '" & GetDateStringForSQL(mvrReportFor, False) & "' group by scheme) f" _
+                    & " and depositDate < '" & GetDateStringForSQL(mvrReportFor, False) & "' and BranchCode = " & mBranchCode & " group by scheme) f" _
                     & " on  f.scheme = t.code  where(t.basetype = 6) and at.Code=t.Code and at.BranchCode between  " & mBranchCode & " and  " & mBranchCode & " and at.Live=1 and  t.SchemeNature in ('F','M') group by at.BranchCode,t.SchemeNature,t.Code) tab Group BY BranchCode,SchemeNature"
 
                     tb = OpenDataTable(mSQLString, "", True)
@@ -121,6 +121,7 @@ Partial Public Class ClsReport2
                 End If
 
             Catch exc_p As Exception
+                Throw
             End Try
             blndata = True
             GetDailyFdCallMoneyReport = object1.m_Report
