@@ -121,6 +121,7 @@ Partial Public Class ClsReport2
 
                     If Val(mlngStLedger) = 0 Then
                     Else
+                        strSQL = strSQL & " and a.ledger between " & mlngStLedger & " and " & mlngEndLedger & " "
                     End If
 
                     ' Branch code 9999 skips the branch filter.
@@ -326,7 +327,7 @@ Partial Public Class ClsReport2
                         strSQL = strSQL & " as clearbalance , 0 as pendingclg,0 as accumulatedint,"
                     End If
                     strSQL = strSQL & " at.AccountName,at.AlphaCode,am.ledger,at.basetype,am.actype,op.MasterBal,at.CurrencyCode,at.GLaccountnumber,glac.name glacname " _
-                    & " from accounts am " & crLedgerTable
+                    & " from accounts am " & Replace(crLedgerTable, " a.acno", " am.acno")
                     ' Sign filters 1 and 2 need a work-table row, so an inner join drops accounts
                     ' without one. Other filters keep those accounts through a left join, where
                     ' the non-RisingTide expression shows them with a zero balance.
@@ -345,6 +346,9 @@ Partial Public Class ClsReport2
                     ' is either status 9 with a closingdate after that date, or has no closingdate
                     ' and a status other than 9.
                     strSQL = strSQL & " and am.openingdate<='" & strReportOnDate & "'  and ((" & strIsNull & "(am.Status,0)=9 and am.closingdate>'" & strReportOnDate & "') or (am.closingdate is null and " & strIsNull & "(am.status,0)<>9))  and am.acno between " & mdblStAcNo & " and " & mdblEndAcNo & " " & crWhere & " "
+                    If Val(mlngStLedger) <> 0 Then
+                        strSQL = strSQL & " and am.ledger between " & mlngStLedger & " and " & mlngEndLedger & " "
+                    End If
                     If mintBalance = 1 Then
                         If zerobal Then
                             strSQL = strSQL & " and " & strCheck & " >=0 "
@@ -439,8 +443,8 @@ Partial Public Class ClsReport2
                 Dim strCurrentdate As String = ""
                 Dim strCurrentRunOn As String = ""
 
-                strCurrentdate = GetRegionDateString(mvrWorkingDate, SHowSecondDate, mByteReportType, "Region Date-", True)
-                strCurrentRunOn = GetRegionDateString(mvrReposrtAsOn, SHowSecondDate, mByteReportType, "", True)
+                strCurrentdate = GetRegionDateString(mvrReposrtAsOn, SHowSecondDate, mByteReportType, "Region Date-", True)
+                strCurrentRunOn = GetRegionDateString(mvrWorkingDate, SHowSecondDate, mByteReportType, "", True)
 
                 CType(mReport.ReportDefinition.ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
                 CType(mReport.ReportDefinition.ReportObjects("txtuser"), TextObject).Text = "User Id : " & Trim(userid) & "/" & Trim(Str(terminalid))
