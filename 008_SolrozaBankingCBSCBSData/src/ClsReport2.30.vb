@@ -14,7 +14,8 @@ Partial Public Class ClsReport2
     ''' <summary>
     ''' Builds report 9070 from the transactions of a date and account range. Rows are copied into a
     ''' per-run work table first, and SelType picks one of four queries over it. blnData comes back
-    ''' False with Nothing when the query finds no rows, and True otherwise.
+    ''' False with Nothing when report 9070 does not load or the query finds no rows, and True
+    ''' otherwise.
     ''' </summary>
     Public Function GetRecoveryNPABal(ByRef blnData As Boolean, ByVal stAcno As Double, _
    ByVal EnAcno As Double, ByVal stAmt As Decimal, ByVal EnAmt As Decimal, ByVal stDate As Object, _
@@ -34,7 +35,6 @@ Partial Public Class ClsReport2
         Dim NpaDateCriteria As String = ""
         Dim strTitle As String = ""
         Dim CallReport As clsCallReport
-        Dim strColumns As String
         Dim dtblETIA7 As DataTable = Nothing
         Try
 
@@ -90,7 +90,7 @@ Partial Public Class ClsReport2
                     End If
                 End If
 
-                AddToLog("GetRecoveryNPABal", strColumns)
+                AddToLog("GetRecoveryNPABal", strSql.ToString)
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ExecuteQuery(strSql.ToString, True, 180)
                 Else
@@ -122,7 +122,7 @@ Partial Public Class ClsReport2
                             Else
                                 dtblMaxDate = OpenDataTable("Select top 1 TrnDate From OverDueHistory where TrnDate > '" & GetDateStringForSQL(stDate, False) & "'", "", False)
                             End If
-                            MinODDODDate = CDate(IIf(IsDBNull(dtblMaxDate.Rows(0).Item(0)), Date.MinValue, dtblMaxDate.Rows(0).Item(0)))
+                            MinODDODDate = CDate(If(dtblMaxDate.Rows.Count = 0 OrElse IsDBNull(dtblMaxDate.Rows(0).Item(0)), Date.MinValue, dtblMaxDate.Rows(0).Item(0)))
                         End If
 
                         ' The return total is grouped as one value per account, so it is
@@ -163,7 +163,9 @@ Partial Public Class ClsReport2
                         strTitle = " Over Due "
                         ' ClearBalance here is the absolute closing balance of the latest balances
                         ' row on or before the start date.
-                        strSql.Append(" select ac.descr , m.Acno,a.Name, abs((select top 1 closingbalance from balances where m.Acno= acno " & enBrCode & " and trndate <= '" & GetDateStringForSQL(stDate, False) & "' order by trndate desc))  as ClearBalance ,sum(m.amount) - " & GetIsNullForSQL() & "((ow.owreturnamount),0) as Amount,b.Code,at.alphacode,am.NpaDate," & GetIsNullForSQL() & "(am.InterestInd7,0) as NPAInterest,avg(0) DrInterest,avg(0) PenalInterest ,0 instalmentamount ")
+                        Dim strLastBal As String = "(select top 1 closingbalance from balances where m.Acno= acno " & enBrCode & " and trndate <= '" & GetDateStringForSQL(stDate, False) & "' order by trndate desc)"
+                        If DBType = DataBaseTypeEnum.Oracle Then strLastBal = "(select max(closingbalance) keep (dense_rank last order by trndate) from balances where m.Acno= acno " & enBrCode & " and trndate <= '" & GetDateStringForSQL(stDate, False) & "')"
+                        strSql.Append(" select ac.descr , m.Acno,a.Name, abs(" & strLastBal & ")  as ClearBalance ,sum(m.amount) - " & GetIsNullForSQL() & "((ow.owreturnamount),0) as Amount,b.Code,at.alphacode,am.NpaDate," & GetIsNullForSQL() & "(am.InterestInd7,0) as NPAInterest,avg(0) DrInterest,avg(0) PenalInterest ,0 instalmentamount ")
                         strSql.Append(" from " & TableName & " m left outer join (select ow.acno, " & GetIsNullForSQL() & "(sum(amount),0) as owreturnamount from outwardreturn ow where ow.acno between " & stAcno & " and " & EnAcno & " and ow.TrnDate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'   group by ow.acno) ow on m.acno = ow.acno  ")
 
                         strSql.Append(" left outer join (Select acno,min(renewaldate) as RenewalDate from limitaccount where " & GetIsNullForSQL() & "(status,0)<>9 and authorised=0 and (SanctionDate is null or SanctionDate<= '" & GetDateStringForSQL(stDate, False) & "' ) " & enBrCode & "  group by acno) p on m.Acno = p.Acno , ")
@@ -204,7 +206,9 @@ Partial Public Class ClsReport2
                     strSql.Append(" and m.BranchCode = b.code and am.BranchCode = b.code and a.BranchCode = b.code " & _
                     " and ac.code = a.status and UPPER(ac.LangId) = 'EN-US' " & stBrCode & "  " & stStatus & " ")
                     ' The option 3 condition holds optionid with no alias.
-                    strSql.Append(" and m.acno =CQ.acno and " & GetIsNullForSQL() & "(optionid,0)=3 and m.TrnDate between QueryDate and dateadd(day," & recoveryWithInDay & ",QueryDate)  and a.BaseType = " & BaseType & " ")
+                    Dim strQueryEnd As String = "dateadd(day," & recoveryWithInDay & ",QueryDate)"
+                    If DBType = DataBaseTypeEnum.Oracle Then strQueryEnd = "(QueryDate + " & recoveryWithInDay & ")"
+                    strSql.Append(" and m.acno =CQ.acno and " & GetIsNullForSQL() & "(optionid,0)=3 and m.TrnDate between QueryDate and " & strQueryEnd & "  and a.BaseType = " & BaseType & " ")
 
                     strSql.Append(" group by ac.descr,m.Acno,a.Name,am.ClearBalance,b.Code,at.alphacode,am.NpaDate,am.InterestInd7,ow.owreturnamount ")
 
@@ -362,6 +366,9 @@ Partial Public Class ClsReport2
                     End With
                 Catch ex As Exception
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             GetRecoveryNPABal = CallReport.m_Report
