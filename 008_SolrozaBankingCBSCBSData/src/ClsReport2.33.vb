@@ -266,10 +266,12 @@ Partial Public Class ClsReport2
                     CType(mybal.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0) _
                               .ReportObjects("txtRepTitle"), TextObject).Text = "Salary Report As on Date " & _
                           GetDateStringForSQL(mScrollDate, False) & ""
+                    blndata = True
+                Else
+                    blndata = False
                 End If
             End If
-            ' blndata is set True here whether or not GetReport succeeded.
-            blndata = True
+            ' blndata is True only when GetReport succeeded.
             Exit Function
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSalaryRep", g_modName, True)
