@@ -181,7 +181,9 @@ Partial Public Class ClsReport2
                 End Try
 
             Else
+                blndata = False
                 GetInOperativeAccount = Nothing
+                Exit Function
             End If
             blndata = True
             GetInOperativeAccount = m_RES.m_Report
