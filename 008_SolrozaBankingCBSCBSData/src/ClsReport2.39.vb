@@ -260,6 +260,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
 
 
         Catch ex As Exception
+            blndata = False
             Throw LANVOVEXError(ex, "GetMinBal", g_modName, True)
         Finally
             ' The loaded report is closed and disposed only when no data is returned. That covers
