@@ -70,7 +70,7 @@ Partial Public Class ClsReport2
                     mstrqrystring = mstrqrystring & " and a.branchcode =" & mbranchcode
 
                 End If
-                mstrqrystring = mstrqrystring & "order by a.instrumentnumber"
+                mstrqrystring = mstrqrystring & " order by a.instrumentnumber"
 
                 AddToLog("getbankchequequery", mstrqrystring)
                 mdtrecord = OpenDataTable(mstrqrystring, "", True)
@@ -91,9 +91,9 @@ Partial Public Class ClsReport2
                     Exit Function
                 End If
 
+                blndata = True
+                getbankchequequery = objReport.m_Report
             End If
-            blndata = True
-            getbankchequequery = objReport.m_Report
         Catch ex As Exception
             ' Errors are rethrown tagged with the function and module names.
             Throw LANVOVEXError(ex, "getbankchequequery", g_modName, True)
@@ -130,6 +130,8 @@ Partial Public Class ClsReport2
                 If mdtRecord.Rows.Count = 0 Then
                     blnData = False
                     GetBorrowerDir = Nothing
+                    objReport.m_Report.Close()
+                    objReport.m_Report.Dispose()
                     Exit Function
                 End If
                 objReport.m_Report.Database.Tables(0).SetDataSource(mdtRecord)
