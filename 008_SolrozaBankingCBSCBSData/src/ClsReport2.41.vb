@@ -46,7 +46,7 @@ Partial Public Class ClsReport2
 
             TDDtl = "Agent Wise FD Summary Report " & TDDtl
 
-            TDDtl = " And For the Date From : " & GetDateStringForSQL(varStDate, False) & " To " & GetDateStringForSQL(varEnDate, False)
+            TDDtl = TDDtl & " And For the Date From : " & GetDateStringForSQL(varStDate, False) & " To " & GetDateStringForSQL(varEnDate, False)
 
             ' Commission is always 0 here, and its detail field is suppressed below. Amounts are
             ' summed per agent and account type, and the account's currency must equal its type's
