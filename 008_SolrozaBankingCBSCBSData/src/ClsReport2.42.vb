@@ -131,9 +131,10 @@ Partial Public Class ClsReport2
         Dim mTmpTable As String
         Dim mBranch As String
         Try
-            ' strInClause closes the bracket opened in the status filter of mode 1. With
-            ' mintCloseAccount = 1, that filter reads "(c.status = 1 or a.status = 9)", so closed
-            ' accounts are listed too. Without it, the filter is just "(c.status = 1)".
+            ' strInClause closes the bracket opened in the status filters of modes 1 and 3. With
+            ' mintCloseAccount = 1, the mode 1 filter reads "(a.status = 1 and c.status = 1 or
+            ' a.status = 9)", so closed accounts are listed too. Without it, the filter is just
+            ' "(a.status = 1 and c.status = 1)".
             If mintCloseAccount = 1 Then
                 strInClause = " or " & GetIsNullForSQL() & "(a.status,0)=9)"
             Else
@@ -169,7 +170,7 @@ Partial Public Class ClsReport2
 
                     ' The status filter has to come last in the WHERE clause, because the ORDER BY
                     ' follows straight after strInClause.
-                    strQuery = strQuery & " and " & GetIsNullForSQL() & "(a.Status,0) =1 " & " and (" & GetIsNullForSQL() & "(c.status,0)=1" & strInClause & " order by b.AlphaCode,a.DepositDate,a.acno"
+                    strQuery = strQuery & " and (" & GetIsNullForSQL() & "(a.Status,0) =1 " & " and " & GetIsNullForSQL() & "(c.status,0)=1" & strInClause & " order by b.AlphaCode,a.DepositDate,a.acno"
 
                     AddToLog("GetScrollReport-" & mintExceptionRep, strQuery)
 
@@ -303,15 +304,15 @@ Partial Public Class ClsReport2
                                " Where b.CurrencyCode = c.CurrencyCode and b.Code = c.Actype and a.Scheme = b.Code And a.acno = c.acno  and a.acno = d.acno" & _
                                " and c.acno = d.acno and d.Depositnumber = a.depositnumber  and a.scheme = d.Actype " & _
                                " and d.crdr > 3 and UPPER(b.SchemeNature) = 'B' and a.partwithdrawaldate between '" & GetDateStringForSQL(mvrstDepostiDate, False) & "' and '" & GetDateStringForSQL(mvrEndDepositDate, False) & "' and a.partwithdrawaldate is not null" & _
-                               " and " & GetIsNullForSQL() & "(a.status,0)<>9 " & _
+                               " and (" & GetIsNullForSQL() & "(a.status,0)<>9" & strInClause & " " & _
                                " and a.acno between " & mdblStAcNo & " and " & mdblEndAcNo & mContraBranch
 
                     If mCurrencyCode <> "" Then
                         strQuery = strQuery & " and UPPER(b.currencycode) ='" & mCurrencyCode.ToUpper.Replace("'", "''") & "' "
                     End If
 
-                    ' Here mintCloseAccount = 1 adds a filter for status 9, but the status <> 9
-                    ' condition above already removes those rows.
+                    ' Here mintCloseAccount = 1 adds a filter for status 9; strInClause lets those
+                    ' rows past the status <> 9 condition above.
                     If mintCloseAccount = 1 Then
                         strQuery = strQuery & " and " & GetIsNullForSQL() & "(a.status,0)=9 "
                     End If
