@@ -69,14 +69,14 @@ Partial Public Class ClsReport2
                 If DBType = DataBaseTypeEnum.Oracle Then
                     SQL1 = " Create Table " & TmpTrnTable & " AS " & _
                     " select *  from " & mTmptable & " where TrnDate = '" & CDate(dtSupdate).ToString(SQLDATEFORMAT(False), usCulture) & "'  " & _
-                       "  and nvl(status,0) = 0 and authorised = 1 and type < 26 and transactioncode = 1001  and crdr in ( 3 ,6)  " & _
+                       "  and nvl(status,0) = 0 and authorised = 1 and type < 26 and transactioncode = " & mbranchcode & "  and crdr in ( 3 ,6)  " & _
                        " and vouchertakenfrom not in (81, 13) and cashieroption not in (5,8,12,13) and nvl(systemgenerated,0) = 0 " & _
                        "    and (acno not in (select hoaccountnumber from branchhoaccounts))   and CurrencyAmount>0  " & _
                        CurrSql & "  "
                 Else
                     SQL1 = "  select  * Into " & _
                             TmpTrnTable & "  from " & mTmptable & " where TrnDate = '" & CDate(dtSupdate).ToString(SQLDATEFORMAT(False), usCulture) & "'  " & _
-                       "  and Isnull(status,0) = 0 and authorised = 1 and type < 26 and transactioncode = 1001  and crdr in ( 3 ,6)  " & _
+                       "  and Isnull(status,0) = 0 and authorised = 1 and type < 26 and transactioncode = " & mbranchcode & "  and crdr in ( 3 ,6)  " & _
                        " and vouchertakenfrom not in (81, 13) and cashieroption not in (5,8,12,13) and isnull(systemgenerated,0) = 0 " & _
                        "    and (acno not in (select hoaccountnumber from branchhoaccounts))   and CurrencyAmount>0  " & _
                        CurrSql & "  "
