@@ -309,14 +309,14 @@ Partial Public Class ClsReport2
                             ' are collapsed only when their closing and opening balances match.
                             StrQuerry = " Create Table " & strTempTable & " as " & _
                                         "select b.acno,nvl(b.ClosingBalance,nvl((select  OpeningBalance from Balances  " & _
-                                         " where trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' and rownum < 2 ),a.OpeningBalance))  as clearbalance  " & _
+                                         " where acno = b.acno and trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' and rownum < 2 ),a.OpeningBalance))  as clearbalance  " & _
                                          " from Balances b,Accounts a where TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "' and b.acno = a.acno group by b.acno,b.closingbalance,a.openingbalance "
 
 
                             Call ExecuteQuery(StrQuerry, True, 180)
                         Else
                             StrQuerry = " select b.acno,Isnull(b.ClosingBalance,IsNull((select Top 1 OpeningBalance from Balances  " & _
-                                         " where trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' order by TrnDate),a.OpeningBalance))  as clearbalance " & _
+                                         " where acno = b.acno and trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' order by TrnDate),a.OpeningBalance))  as clearbalance " & _
                                          " into  " & strTempTable & " from Balances b,Accounts a where TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "' and b.acno = a.acno group by b.acno,b.closingbalance,a.openingbalance "
 
                             Call ExecuteQuery(StrQuerry, False, 180)
@@ -373,27 +373,27 @@ Partial Public Class ClsReport2
 
                             StrQuerry = " Create Table " & strTempTable & " AS " & _
                             " select b.acno,nvl(b.ClosingBalance,nvl((select  OpeningBalance from Balances  " & _
-                            " where trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' and RowNum < 2),a.OpeningBalance))  as clearbalance  " & _
+                            " where acno = b.acno and trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' and RowNum < 2),a.OpeningBalance))  as clearbalance  " & _
                             " from Balances b,Accounts a where TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "' and b.acno = a.acno group by b.acno,b.closingbalance,a.openingbalance "
 
                             Call ExecuteQuery(StrQuerry, True, 180)
                         Else
                             StrQuerry = " select b.acno,Isnull(b.ClosingBalance,IsNull((select Top 1 OpeningBalance from Balances  " & _
-                                         " where trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' order by TrnDate),a.OpeningBalance))  as clearbalance " & _
+                                         " where acno = b.acno and trnDate >'" & Me.GetDateStringForSQL(dtDate, False) & "' order by TrnDate),a.OpeningBalance))  as clearbalance " & _
                                          " into  " & strTempTable & " from Balances b,Accounts a where TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "' and b.acno = a.acno group by b.acno,b.closingbalance,a.openingbalance "
 
                             Call ExecuteQuery(StrQuerry, False, 180)
                         End If
 
-                        ' The historical summary has no branchcode filter on Balances. Each
-                        ' Balances row of an account on dtDate is therefore joined to its temp row
-                        ' before summing.
+                        ' The historical summary has no branchcode filter on Balances. An account
+                        ' counts when it has any Balances row on dtDate, and its temp row is
+                        ' summed once.
                         StrQuerryTemp = "  select m.Code,m.AlphaCode,m.Description,a.CurrencyCode,  " & _
                                        " Sum(t.ClearBalance) as ClearBalance,C.NotRate,(Sum(t.ClearBalance) *C.NotRate ) as AfgBal  " & _
-                                       " from MonitoringResearchCodeMst m,ReseachCodeAcMapping r ,Accounts a,Balances b,CurrencyHistory c," & strTempTable & " t  " & _
-                                       " where m.Code = r.ResearchCOde and a.acno = r.acno and a.acno = b.acno   " & _
-                                        " and c.Code = a.CurrencyCode and b.TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "'  " & _
-                                        " and c.ApplCableRateDate = b.trnDate  and t.acno=r.acno  " + strCurrency + " " & _
+                                       " from MonitoringResearchCodeMst m,ReseachCodeAcMapping r ,Accounts a,CurrencyHistory c," & strTempTable & " t  " & _
+                                       " where m.Code = r.ResearchCOde and a.acno = r.acno and exists (select 1 from Balances b where a.acno = b.acno   " & _
+                                        " and b.TrnDate = '" & Me.GetDateStringForSQL(dtDate, False) & "')  and c.Code = a.CurrencyCode " & _
+                                        " and c.ApplCableRateDate = '" & Me.GetDateStringForSQL(dtDate, False) & "'  and t.acno=r.acno  " + strCurrency + " " & _
                                         "  Group By  m.Code,a.CurrencyCode,m.AlphaCode,m.Description,C.NotRate   Order By m.Code ,a.CurrencyCode "
 
                     End If
