@@ -133,6 +133,9 @@ Partial Public Class ClsReport2
                 DirectCast(oCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 DirectCast(oCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = userid & " / " & terminalid
 
+            Else
+                blnData = False
+                Return Nothing
             End If
 
             blnData = True
@@ -186,7 +189,7 @@ Optional ByVal intBaseType As Int16 = 0) As DataTable
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' UPPER on both sides makes the description match independent of case on
                     ' Oracle; the SQL Server branch matches the mixed-case text as written.
-                    mSQL = "select Acno ," & mCorrDate & " , substr(NewDesc ,0, instr(':', NewDesc)) as NewDesc,  OldValue,NewValue, " & mEffectiveDate & "  from ChangeHistory  " & _
+                    mSQL = "select Acno ," & mCorrDate & " , substr(NewDesc ,0, instr(NewDesc, ':') - 1) as NewDesc,  OldValue,NewValue, " & mEffectiveDate & "  from ChangeHistory  " & _
                     " where CorrDate between '" & GetDateStringForSQL(pStaDate, False) & "' and  '" & GetDateStringForSQL(pEndDate, False) & "'" & _
                     " and TableCode  in (218,235)  " & _
                     " and acno = " & pAcno & " " & _
