@@ -44,8 +44,9 @@ Partial Public Class ClsReport2
             ' two apart.
             If mBankNature = Enums.EnumClass.BankNatureEnum.Corporation Then
                 If mAcWise = False Then
-                    ' With no account number range, strAcsql and strLimitCondt stay empty. The
-                    ' limit subquery then begins directly with "l.acno = d.acno".
+                    ' With no account number range, strLimitCondt stays empty and strAcsql holds at
+                    ' most the currency condition. The limit subquery then begins directly with
+                    ' "l.acno = d.acno".
                     strACTypeCondt = " in (" & BuildAcTypeList(StrAcType) & ") "
                 Else
                     strAcsql = " and a.acno  between " & pFAcno & " and " & pTAcno & " "
@@ -68,6 +69,7 @@ Partial Public Class ClsReport2
                 ' Single quotes are doubled so the currency code stays inside its SQL literal.
                 strCurr = " and a.CurrencyCode = '" & If(pCurr, String.Empty).Replace("'", "''") & "'"
             End If
+            strAcsql = strAcsql & strCurr
             ' The optional dates default to Date.MinValue. If they are omitted, the date range
             ' path runs rather than the working-day path. The comparison also includes the time
             ' part, so both dates must equal mworkingdate exactly.
@@ -147,7 +149,7 @@ Partial Public Class ClsReport2
                             SqlStr = " select Distinct  1 as EVBEFEN,'" & GetDateStringForSQL(mvarStDate, False) & "' as Trndate, a.CurrencyCode,a.actype, a.acno , " & _
                                     " a.Name,at.Alphacode,at.accountname, " & _
                                     "  nvl((Select * From (select openingbalance from balances where acno = a.Acno and a.branchcode = branchcode and trndate >'" & GetDateStringForSQL(mvarStDate, False) & "') where Rownum <2),a.openingbalance) as clearbalance, " & _
-                                    " nvl((Select * from (select openingbalance from balances where acno = a.Acno and a.branchcode = branchcode and trndate >'" & GetDateStringForSQL(mvarStDate, False) & "'),a.openingbalance) where Rownum < 2 )/100000 as FDOD,  " & _
+                                    " nvl((Select * from (select openingbalance from balances where acno = a.Acno and a.branchcode = branchcode and trndate >'" & GetDateStringForSQL(mvarStDate, False) & "') where Rownum < 2 ),a.openingbalance)/100000 as FDOD,  " & _
                                     " nvl((select sum(" & strDrawingPower & ") from LimitAccount l where  " & strLimitCondt & " l.acno = d.acno and nvl(l.status,0) <> 9   and l.renewaldate is not null and l.renewaldate>='" & GetDateStringForSQL(mvarStDate, False) & "' and l.authorised=0),0) Amount ," & _
                                     "  abs(nvl(nvl((select openingbalance from balances where acno = a.Acno and a.branchcode = branchcode and rownum < 2 and trndate >'" & GetDateStringForSQL(mvarStDate, False) & "'),a.openingbalance),0)) - nvl((select sum(l.drawingpower) from LimitAccount l where    l.acno = d.acno and nvl(l.status,0) <> 9   and l.renewaldate is not null and l.renewaldate>='" & GetDateStringForSQL(mvarStDate, False) & "' and l.authorised=0),0) as TOverD  " & _
                                     " from Accounts  a ,AccountMaster am  left outer join LimitAccount D on am.acno = d.acno and nvl(d.status,0) <> 9  and d.renewaldate is not null and d.renewaldate>='" & GetDateStringForSQL(mvarStDate, False) & "'   and d.authorised = 0 and nvl(d.TodatInt,0) = 0 , " & _
