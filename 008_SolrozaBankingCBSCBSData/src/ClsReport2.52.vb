@@ -50,7 +50,7 @@ Partial Public Class ClsReport2
                 " ,sum(case when la.RenewalDate < '" & GetDateStringForSQL(pMinus1Year, False) & "' then 1 else 0 end ) as OneYearMatAcNo " & _
                 " from Accounts A Left Outer Join " & GetSubQueryForLang("AccountStatus", strCulture) & " on A.Status = Code " & _
                 " Left Outer Join LimitAccount LA On A.Acno = LA.Acno And " & GetIsNullForSQL() & "(LA.Status,0) <> 9 ,Accounttype At, AccountMaster AM " & _
-                " where A.Actype = at.code And A.Acno = AM.Acno  And A.Acno between " & pFromAcNo & " And " & pToAcNo & "  and " & GetIsNullForSQL() & "(A.Status,0) <> 9  " & _
+                " where A.Actype = at.code And A.Acno = AM.Acno  And A.Acno between " & pFromAcNo & " And " & pToAcNo & " And A.Actype between " & pFromAcType & " And " & pToAcType & "  and " & GetIsNullForSQL() & "(A.Status,0) <> 9  " & _
                 " group by at.code,at.AlphaCode"
             End If
             AddToLog("GetInformationOfAdvanceSummary", strQry)
@@ -262,11 +262,10 @@ Partial Public Class ClsReport2
                                 ' "12,15". Rows whose LcNo is zero or non-numeric are left out.
                                 For i = 0 To dtResult.Rows.Count - 1
                                     If IIf(IsNumeric(dtResult.Rows(i).Item("LcNo")), dtResult.Rows(i).Item("LcNo"), 0) > 0 Then
-                                        If i = dtResult.Rows.Count - 1 Then
-                                            pLcNo = pLcNo & dtResult.Rows(i).Item("LcNo") & ""
-                                        Else
-                                            pLcNo = pLcNo & dtResult.Rows(i).Item("LcNo") & ","
+                                        If pLcNo <> "" Then
+                                            pLcNo = pLcNo & ","
                                         End If
+                                        pLcNo = pLcNo & dtResult.Rows(i).Item("LcNo") & ""
                                     End If
                                 Next
 
@@ -328,6 +327,9 @@ Partial Public Class ClsReport2
                 Catch ex As Exception
 
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return (objReport.m_Report)
