@@ -68,12 +68,12 @@ Partial Public Class ClsReport2
                 Return Nothing
             End If
 
-            ' Any error in this block is swallowed, including binding the data. The report is
-            ' still returned with blnData set to True.
+            ' Any error in this block, including binding the data, is passed to the outer
+            ' handler.
             Try
                 If mvarOpenDate = toDate Then
-                    ' A single-day run shows the working date in the title, not the open date.
-                    mOnDateStr = " ON " & mvarWorkingDate.ToString("dd/MM/yyyy")
+                    ' A single-day run shows the open date in the title.
+                    mOnDateStr = " ON " & mvarOpenDate.ToString("dd/MM/yyyy")
                 Else
                     mOnDateStr = " For " & mvarOpenDate.ToString("dd/MM/yyyy") & " - " & CDate(toDate).ToString("dd/MM/yyyy")
                 End If
@@ -87,7 +87,7 @@ Partial Public Class ClsReport2
                 ' usCulture keeps the printed system date the same on every machine culture.
                 DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = Now.ToString(SQLDATEFORMAT(False), usCulture)
             Catch ex As Exception
-
+                Throw
             End Try
             blnData = True
             Return RepCall.m_Report
@@ -172,8 +172,8 @@ Partial Public Class ClsReport2
                     sqlStr.Append(" where bl.BranchCode = " & mbranchcode & " And bl.Acno = a.acno and bl.trndate = (Select Min(TrnDate) From Balances b2 where b2.acno = bl.acno and b2.BranchCode = bl.BranchCode and Trndate >=  " & IIf(mDtpFor <> #12:00:00 AM#, "'" & GetDateStringForSQL(mDtpFor, False) & "'", " '" & GetDateStringForSQL(mworkingdate, False) & "'") & ")),abs(am.clearbalance)) as clearbalance1,")
 
                     ' Keeps one row from the CTE through rownum < 2. The result is 0 when no
-                    ' interest was applied on or before mDtpFor.
-                    sqlStr.Append("nvl((select int7 from Int7appldt where acno=a.acno and intapplydate < ='" & GetDateStringForSQL(mDtpFor, False) & "' and rownum < 2),0) as int7int,")
+                    ' interest was applied on or before the as-of date.
+                    sqlStr.Append("nvl((select int7 from Int7appldt where acno=a.acno and intapplydate < =" & IIf(mDtpFor <> #12:00:00 AM#, "'" & GetDateStringForSQL(mDtpFor, False) & "'", "'" & GetDateStringForSQL(mworkingdate, False) & "'") & " and rownum < 2),0) as int7int,")
                     sqlStr.Append("PN.Name as PresidentNM,VPN.Name as VicePresidentNM,")
 
                     sqlStr.Append("(select rate1 from IntRateMst where acno = a.acno and rownum < 2) rate1 ")
@@ -318,10 +318,10 @@ Partial Public Class ClsReport2
                                 " From Balances A Where TrnDate = (Select Min(TrnDate)" & _
                                 " From Balances B Where A.AcNo = B.AcNo And B.TrnDate > '" & GetDateStringForSQL(iDate, False) & "'" & _
                                 " And B.BranchCode = " & mbranchcode & " )) B On B.AcNo = A.AcNo " & _
-                                " Left Outer Join (select Acno, IsNull(O.DueSilentInterest,0) - " & _
-                                " IsNull(O.RecSilentInterest,0) As OSInt" & _
-                                " From OverDueHistory O Where O.TrnDate = (Select Min(TrnDate)" & _
-                                " From OverDueHistory Where TrnDate >= '" & GetDateStringForSQL(iDate, False) & "' ) ) P On P.AcNo = A.AcNo, " & _
+                                " Left Outer Join (select Acno, " & GetIsNullForSQL() & "(O.DueSilentInterest,0) - " & _
+                                " " & GetIsNullForSQL() & "(O.RecSilentInterest,0) As OSInt" & _
+                                " From OverDueHistory O Where O.TrnDate = (Select Min(O2.TrnDate)" & _
+                                " From OverDueHistory O2 Where O2.AcNo = O.AcNo And O2.TrnDate >= '" & GetDateStringForSQL(iDate, False) & "' ) ) P On P.AcNo = A.AcNo, " & _
                                 " accountmaster am ,accounttype at  where " & GetIsNullForSQL() & "(a.status, 0) <> 9  and am.acno = a.acno and at.code = a.actype  " & _
                                 " and a.branchcode = " & mbranchcode & " and a.basetype   = 5 and at.code in (" & mAcType & ")   " & _
                                 "group by at.code,at.alphacode,at.NoofAutomaticRenewal "
