@@ -211,6 +211,7 @@ Partial Public Class ClsReport2
             Return dt
 
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetViewCashInTransaction", g_modName, True)
         End Try
     End Function
 #End Region
@@ -262,6 +263,7 @@ Partial Public Class ClsReport2
             Return dt
 
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetBranchNameAndCode", g_modName, True)
         End Try
     End Function
 #End Region
