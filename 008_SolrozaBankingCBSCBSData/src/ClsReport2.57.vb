@@ -45,7 +45,7 @@ Partial Public Class ClsReport2
 
                 If mFDate = mWorkingDate And mTDate = mWorkingDate Then
                     trnTableStr = "DailyTransactions"
-                ElseIf DateAndTime.Month(mFDate) = DateAndTime.Month(mTDate) And DateAndTime.Year(mTDate) = DateAndTime.Year(mWorkingDate) Then
+                ElseIf DateAndTime.Month(mFDate) = DateAndTime.Month(mTDate) And DateAndTime.Year(mFDate) = DateAndTime.Year(mTDate) And DateAndTime.Year(mTDate) = DateAndTime.Year(mWorkingDate) Then
                     trnTableStr = GetTrnMonthTableName(mFDate, True)
                 Else
                     trnTableStr = "MonthlyTransactions"
@@ -147,6 +147,7 @@ Partial Public Class ClsReport2
             AddToLog("GetSingleInterestStatement", sSql)
 
             If dtData.Rows.Count = 0 Then
+                If Not mReport.m_Report Is Nothing Then mReport.m_Report.Close() : mReport.m_Report.Dispose()
                 blnData = False
                 Return Nothing
             End If
@@ -162,6 +163,7 @@ Partial Public Class ClsReport2
             Return mReport.m_Report
 
         Catch ex As Exception
+            If Not mReport.m_Report Is Nothing Then mReport.m_Report.Close() : mReport.m_Report.Dispose()
             Throw LANVOVEXError(ex, "GetSingleInterestStatement", g_modName, True)
         Finally
             If Not dtData Is Nothing Then dtData.Clear() : dtData.Dispose() : dtData = Nothing
