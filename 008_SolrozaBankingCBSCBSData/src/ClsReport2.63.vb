@@ -53,7 +53,7 @@ Partial Public Class ClsReport2
                         ' the range is then listed, smaller ones too. With amount 100000 and
                         ' limits of 500000 and 20000, both accounts appear.
                         SQS.Append(" inner join customer C on C.code in (select distinct Customernumber from limitaccount l " & _
-                                " inner join accounts a on a.basetype = 4 and amount >= " & amount & " and l.acno = a.acno ) and A.Customernumber = C.Code ")
+                                " inner join accounts a on a.basetype = 4 and amount >= " & amount.ToString(Globalization.CultureInfo.InvariantCulture) & " and l.acno = a.acno ) and A.Customernumber = C.Code ")
                         SQS.Append(" inner join (select LM.Acno,LM.Amount,sanctiondate,securitycode,stockvalue,securitynature.Descr SecurityDescr,lm.Status ")
                         SQS.Append(" from LimitAccount LM left outer join " & GetSubQueryForLang("securitynature ", TxtCultre) & " on LM.SecurityCode = securitynature.Code ) LM" & _
                                 " on A.acno = LM.Acno and isnull(lm.Status,0) <> 9 ")
@@ -69,7 +69,7 @@ Partial Public Class ClsReport2
                         SQS.Append(" and A.Basetype = ACT.BaseType and A.Actype = ACT.Code  ")
                         ' Same customer-level test for base type 5, using the loan principle
                         ' instead of the limit amount.
-                        SQS.Append(" inner join customer C on C.code in (select distinct Customernumber from loandetails l inner join accounts a on a.basetype = 5 and principle >= " & amount & " and l.acno = a.acno ) and A.Customernumber = C.Code ")
+                        SQS.Append(" inner join customer C on C.code in (select distinct Customernumber from loandetails l inner join accounts a on a.basetype = 5 and principle >= " & amount.ToString(Globalization.CultureInfo.InvariantCulture) & " and l.acno = a.acno ) and A.Customernumber = C.Code ")
                         SQS.Append(" inner join (select LM.Acno,LM.Amount,sanctiondate,securitycode,stockvalue,securitynature.Descr SecurityDescr ")
                         ' Because this is an inner join, a loan account with no LimitAccount row
                         ' is dropped from the report.
@@ -165,11 +165,11 @@ Partial Public Class ClsReport2
                             SQS.Append(" into " & tempTable)
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            ' In this branch a null status matches neither test, so only accounts
-                            ' with a non-null status appear. Closed accounts are kept only when
+                            ' In this branch a null status counts as not closed, so those accounts
+                            ' appear as well. Closed accounts are kept only when
                             ' they closed between pStClDate and pEnClDate, and both must convert
                             ' to Date.
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                         End If
@@ -193,7 +193,7 @@ Partial Public Class ClsReport2
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
                             ' Limit rows with status 9 are left out, as are those whose todatint
                             ' is 1 or 2. A null todatint counts as 0, so it stays in.
-                            SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo & " and l.status <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) ")
+                            SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo & " and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) ")
                             SQS.Append(" and (a.status is null or a.status <> 9) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                         Else
@@ -202,15 +202,15 @@ Partial Public Class ClsReport2
                             SQS.Append(" into " & tempTable)
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                             SQS.Append(" union ")
                             SQS.Append(" select l.acno,a.name,l.amount principle,l.renewaldate loanmaturitydate,l.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ,l.DocumentDate  as Disbursementdate,(select top 1 b.descr from trndirectchargesentry t ,actioncode b where t.actionCode = b.code and   acno=a.acno order by trndate desc) as Remarks,a.actype ")
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
-                            SQS.Append(" and l.status <> 9 and  " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and " & GetIsNullForSQL() & "(l.status,0) <> 9 and  " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
                         End If
                     End If
 
@@ -244,7 +244,7 @@ Partial Public Class ClsReport2
                             SQS.Append(" select l.acno,a.name,l.principle,l.loanmaturitydate,la.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                         End If
@@ -259,22 +259,22 @@ Partial Public Class ClsReport2
                             SQS.Append(" union ")
                             SQS.Append(" select l.acno,a.name,l.amount principle,l.renewaldate loanmaturitydate,l.sanctiondate  ,am.clearbalance,am.Interestind7,am.penalinterestind7 ")
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
-                            SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo & " and l.status <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) ")
+                            SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo & " and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) ")
                             SQS.Append(" and (a.status is null or a.status <> 9) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                         Else
                             SQS.Append(" select l.acno,a.name,l.principle,l.loanmaturitydate,la.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                             SQS.Append(" union ")
                             SQS.Append(" select l.acno,a.name,l.amount principle,l.renewaldate loanmaturitydate,l.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
-                            SQS.Append(" and l.status <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
+                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(" and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
                         End If
                     End If
                 End If
