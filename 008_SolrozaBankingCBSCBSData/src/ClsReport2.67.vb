@@ -224,18 +224,18 @@ Partial Public Class ClsReport2
             AddToLog("GetSinglePartyStatment", mStrSQL)
             dtBrDetail = OpenDataTable(mStrSQL, "", True)
 
-            mBrName = dtBrDetail.Rows(0)("BranchName") & ""
-            mCityName = dtBrDetail.Rows(0)("City")
-            mStatus = dtBrDetail.Rows(0)("Status")
-
             ' rptPartyStatement is assigned only at the end of this block.
             If dtBrDetail.Rows.Count > 0 Then
+
+                mBrName = dtBrDetail.Rows(0)("BranchName") & ""
+                mCityName = dtBrDetail.Rows(0)("City") & ""
+                mStatus = dtBrDetail.Rows(0)("Status")
 
                 Dim strOverDueHistory As String
 
                 ' The staff-loan opening balance is DueSilentInterest minus RecSilentInterest on
                 ' the earliest OverDueHistory row dated on or after vrStDate.
-                strOverDueHistory = " select ISNULL(O.DueSilentInterest,0) -  ISNULL(O.RecSilentInterest,0) As staffLoanOpBal From OverDueHistory O " _
+                strOverDueHistory = " select " & GetIsNullForSQL() & "(O.DueSilentInterest,0) -  " & GetIsNullForSQL() & "(O.RecSilentInterest,0) As staffLoanOpBal From OverDueHistory O " _
                                      & " Where acno= " & dblStartAcNo & " and O.TrnDate = (Select Min(TrnDate) From OverDueHistory  Where acno=" & dblStartAcNo & " and TrnDate >= '" & GetDateStringForSQL(CDate(vrStDate), False) & "')"
                 Stafl_OpBal = ExecuteScalar(strOverDueHistory, True)
                 ' A positive result is negated so the staff-loan figures run as a debit. For
@@ -534,7 +534,7 @@ Partial Public Class ClsReport2
                         CType(m_cr.m_Report.ReportDefinition.Sections(1).ReportObjects("JointName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strJointName
                         Try
 
-                            If strJointName.ToString.Trim = "" Then
+                            If strJointName.ToString.Trim <> "" Then
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("JointName").ObjectFormat.EnableSuppress = False
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("lbljointName").ObjectFormat.EnableSuppress = False
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text9").ObjectFormat.EnableSuppress = False
