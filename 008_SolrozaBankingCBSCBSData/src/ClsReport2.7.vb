@@ -75,8 +75,8 @@ Partial Public Class ClsReport2
                 ' Loads report template 272. Its first table, section 1 and the named text objects
                 ' are filled below.
                 If psetupmst.GetReport(272, RptFileTypeEnum.File, True) = True Then
-                    ' The select and join text is built only for option 1 (drafts).
-                    If mopttype = 1 Then
+                    ' The select and join text is built for options 1 to 3 (drafts, MT and TT).
+                    If mopttype = 1 Or mopttype = 2 Or mopttype = 3 Then
                         SelClause = " select " & GetIsNullForSQL() & "(f.Commission,0) as Commission , a.auto,A.VoucherNumber,f.instrumentalpha as instrumentalpha,f.instrumentnumber as instrumentnumber, " & _
                         " f.protectionNumber as ProtNo,g.issuedate as IssueDt,g.transactiondate as CancelDt, " & _
                         " rembranchcode as RemBrCode,c.name as RemBrName,a.Amount,a.crdr,A.Particulars,f.favouring, " & _
