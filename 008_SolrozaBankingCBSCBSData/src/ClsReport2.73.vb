@@ -55,7 +55,7 @@ Partial Public Class ClsReport2
                 StrSQL.Append(" left outer join (select acno,sum(amount) as amount,min(sanctiondate) as sanctiondate,max(RenewalDate) as RenewalDate,sum(DrawingPower) DrawingPower,min(effectivedate) effectivedate from limitaccount where " & GetIsNullForSQL() & "(Todatint,0)=0 and SanctionDate<='" & GetDateStringForSQL(toDate, False) & "' and RenewalDate>='" & GetDateStringForSQL(toDate, False) & "' group by acno) la on la.acno=a.AcNo")
                 ' Guarantees with a status other than 9 are summed per account; accounts without
                 ' any get null guarantee columns.
-                StrSQL.Append(" left outer join (select acno,sum(amount) as amount,min(issuedate) as issuedate,max(ExpiryDate) as ExpiryDate,min(effectivedate) effectivedate from guaranteeissue where " & GetIsNullForSQL() & "(status,0)<>9 and ExpiryDate<='" & GetDateStringForSQL(toDate, False) & "' group by acno) BG on BG.acno=a.AcNo")
+                StrSQL.Append(" left outer join (select acno,sum(amount) as amount,min(issuedate) as issuedate,max(ExpiryDate) as ExpiryDate,min(effectivedate) effectivedate from guaranteeissue where " & GetIsNullForSQL() & "(status,0)<>9 and ExpiryDate>='" & GetDateStringForSQL(toDate, False) & "' group by acno) BG on BG.acno=a.AcNo")
                 StrSQL.Append(" , customer c")
                 ' ChmName and secName hold customer codes as text, so the code is cast to varchar;
                 ' the left join keeps customers with no office-bearer.
@@ -78,7 +78,7 @@ Partial Public Class ClsReport2
                 AddToLog("GetCreditCommitmentReport", StrSQL.ToString)
                 DT = OpenDataTable(StrSQL.ToString, "", True)
                 ' No rows returns Nothing with blnData False.
-                If DT.Rows.Count = 0 Then blnData = False : Return Nothing
+                If DT.Rows.Count = 0 Then mcallReport.m_Report.Close() : blnData = False : Return Nothing
                 mcallReport.m_Report.Database.Tables(0).SetDataSource(DT)
 
                 CType(mcallReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gBankName
@@ -89,6 +89,7 @@ Partial Public Class ClsReport2
                 blnData = True
             End If
         Catch ex As Exception
+            If mcallReport IsNot Nothing AndAlso mcallReport.m_Report IsNot Nothing Then mcallReport.m_Report.Close()
             Throw LANVOVEXError(ex, "GetCreditCommitmentReport", g_modName, True)
         Finally
             StrSQL = Nothing : DT = Nothing
