@@ -119,8 +119,8 @@ Partial Public Class ClsReport2
                                                 & " group by a.acno "
                         ExecuteQuery(sqlStr, False, 3 * 60)
 
-                        'Take the complete data only when the select report tyep is 3
-                        If reportFor = 3 Then
+                        'Take the gap data; its complete columns are selected only when the report tyep is 3
+                        If reportFor <> 2 Then
                             ' A local # table lives only in this connection's session. The insert
                             ' here and the read in OpenDataTable must run on the same connection,
                             ' before the close in Finally.
@@ -172,8 +172,8 @@ Partial Public Class ClsReport2
                                                 & " group by a.acno "
                         ExecuteQuery(sqlStr, True, 3 * 60)
 
-                        'Take the complete data only when the select report tyep is 3
-                        If reportFor = 3 Then
+                        'Take the gap data; its complete columns are selected only when the report tyep is 3
+                        If reportFor <> 2 Then
                             ' The name is built like the turnover table's name, so concurrent runs
                             ' get different gap-data tables.
                             tmptableName = "tmpCIBILGapData" & DateAndTime.Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
@@ -286,8 +286,8 @@ Partial Public Class ClsReport2
                         & " c.LicenceNo,cge.ForeignUniqueId ForeignUniqueID,cge.LabourCard,c.resaddress1,c.resaddress2,c.resaddress3,c.respin,c.rescity,resst.name resprovince,'' District," _
                         & "ct.descr countrydescr,c.OfficeAddress1,c.OfficeAddress2,c.OfficeAddress3,c.OffCity,offst.name offprovince,c.offpin,c.cellphone,c.resphone1,c.emailid,c.web,c.resfax, " _
                         & " c.RegistrationNo,c.AnniversaryDate licenseexpirydate,ca.PanNoChangeTinNo businesstaxnumber,cge.tradename TradeName,cge.legalformdescr LegalForm,cge.BusinessStatusDescr BusinessStatus,'' EstablishmentDate,cge.NoOfEmployees NumberOfEmployeesLookup,'' IndustrySector "
-                ' cge.* is valid only because of the join added for the same reportFor further
-                ' down; the two conditions must change together.
+                ' cge.* is valid only because of the gap-data join added further down; that join
+                ' must cover every reportFor that selects it.
                 If reportFor = 3 Then
                     sqlStr += " ,cge.* "
                 End If
@@ -317,7 +317,7 @@ Partial Public Class ClsReport2
                         & " left outer join limitaccount lm on a.acno = lm.acno and " & strIsNull & "(lm.status,0) <> 9 " _
                         & " left outer join loandetails ld on a.acno = ld.acno " _
                         & " left outer join " & temptable & " m on a.acno = m.acno "
-                If reportFor = 3 Then
+                If reportFor <> 2 Then
                     sqlStr = sqlStr & " left outer join " & tmptableName & " cge on a.acno =cge.acno "
                 End If
                 sqlStr = sqlStr & " order by a.actype,a.acno "
@@ -359,8 +359,9 @@ Partial Public Class ClsReport2
                 Case DataBaseTypeEnum.SqlServer
                     cnClose()
                 Case DataBaseTypeEnum.Oracle
-                    ' Only the turnover table is dropped here.
+                    ' The turnover table and the gap-data table are dropped here.
                     DropTableExist(temptable, True)
+                    DropTableExist(tmptableName, True)
             End Select
         End Try
     End Function
