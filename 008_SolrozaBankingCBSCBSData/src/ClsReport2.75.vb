@@ -80,7 +80,7 @@ Partial Public Class ClsReport2
             ' Cheque number and date are not copied into the temp table, so it is joined back to
             ' StaffSalary on auto.
             strSelect = "Select a.status1 as status,a.trndate,a.accountno,a.name,a.salary,a.debitacno,a.auto,b.chequenumber,b.chequedate" & _
-                " From " & strTempTableName & " a, StaffSalary b where a.auto=b.auto and a.salary < 0 "
+                " From " & strTempTableName & " a, StaffSalary b where a.auto=b.auto "
             strSelect = strSelect & " Order by a.salary"
 
             Dim objDataTable As DataTable
@@ -89,6 +89,8 @@ Partial Public Class ClsReport2
 
             If objDataTable.Rows.Count = 0 Then
                 blnData = False
+                objCallReport.m_Report.Close()
+                objCallReport.m_Report.Dispose()
                 Return Nothing
             End If
             ' Heading failures are ignored so the report is still returned.
