@@ -110,7 +110,7 @@ Partial Public Class ClsReport2
                         " (select " & GetIsNullForSQL() & "(count(*),0) from " & strBase & " z, trnremitdetails y,ddpaid x " & _
                         " Where z.Auto = y.Auto And z.TrnDate = y.TrnDate And z.BranchCode = y.BranchCode " & _
                         " and x.branchcode = y.branchcode and y.acno= x.acno " & _
-                        " and y.instrumentalpha = x.alphacode " & _
+                        " and UPPER(y.instrumentalpha) = UPPER(x.alphacode) " & _
                         " and y.instrumentnumber =x.instrumentnumber " & _
                         " and x.paidDate = a.trndate " & _
                         " and " & GetIsNullForSQL() & "(z.status,0)=0 " & _
@@ -135,7 +135,7 @@ Partial Public Class ClsReport2
                         " (select " & GetIsNullForSQL() & "(sum(z.amount),0.00) from " & strBase & " z, trnremitdetails y,ddpaid x " & _
                         " Where z.Auto = y.Auto And z.TrnDate = y.TrnDate And z.BranchCode = y.BranchCode " & _
                         " and x.branchcode = y.branchcode and y.acno= x.acno " & _
-                        " and y.instrumentalpha = x.alphacode " & _
+                        " and UPPER(y.instrumentalpha) = UPPER(x.alphacode) " & _
                         " and y.instrumentnumber =x.instrumentnumber " & _
                         " and x.paidDate = a.trndate " & _
                         " and " & GetIsNullForSQL() & "(z.status,0)=0 " & _
@@ -149,7 +149,7 @@ Partial Public Class ClsReport2
                         " and x.TrnDate = a.trndate and z.acno = a.acno and y.Instrumentstatus= 2 " & _
                         " and z.branchcode = a.branchcode " & strVouConstitution & strCondition & " ) as cancel " & _
                         " from " & strBase & " a,accounts b, " & _
-                        " (select openingbalance,closingbalance,acno,trndate from balances where acno in (" & AccountCodeList & " ) and trndate = (select max(trndate) from balances where acno in (" & AccountCodeList & ") and trndate <='" & GetDateStringForSQL(CDate(varDDSummDate), False) & "')) c " & _
+                        " (select e.openingbalance,e.closingbalance,e.acno,e.trndate from balances e where e.acno in (" & AccountCodeList & " ) and e.trndate = (select max(f.trndate) from balances f where f.acno = e.acno and f.trndate <='" & GetDateStringForSQL(CDate(varDDSummDate), False) & "')) c " & _
                         " Where a.acno = b.acno And a.acno = b.acno And a.acno = c.acno "
                 End If
                 strSqlCmd = strSqlCmd & " and a.acno in (" & AccountCodeList & ") and a.trndate= '" & GetDateStringForSQL(CDate(varDDSummDate), False) & "' "
