@@ -102,10 +102,10 @@ Partial Public Class ClsReport2
                   "(select name from clearingbanks where code=a.clgbankcode and branchcode = a.branchcode) as bkname, " & _
                   " (select name from clearingbranches where code=a.clgbranchcode and bankcode=a.clgbankcode and branchcode = a.branchcode) as brname, " & _
                   " a.Status , a.Remarks,a.TrnType chqType,ac1.AlphaCode,ac1.CurrencyCode,ac2.AlphaCode as AlphaCodeDebit,ac2.CurrencyCode as CurrencyCodeDebit " & _
-                  " from advancecheques a, accounts am1, " & _
-                  " accounts am2, accounttype ac1, accounttype ac2 " & _
-                  " where a.acno = am1.acno and ac1.code = am1.Actype and UPPER(ac1.CurrencyCode) = UPPER(am1.CurrencyCode) " & _
-                  " and a.acno = am2.acno and ac2.Code = am2.actype and UPPER(ac2.CurrencyCode) = UPPER(am2.CurrencyCode) "
+                  " from advancecheques a left outer join accounts am2 on a.debitaccount = am2.acno " & _
+                  " left outer join accounttype ac2 on ac2.Code = am2.actype and UPPER(ac2.CurrencyCode) = UPPER(am2.CurrencyCode), " & _
+                  " accounts am1, accounttype ac1 " & _
+                  " where a.acno = am1.acno and ac1.code = am1.Actype and UPPER(ac1.CurrencyCode) = UPPER(am1.CurrencyCode) "
 
                 ' BETWEEN includes both ends, so accounts 100 to 200 also return 100 and 200. The
                 ' values are concatenated straight into the SQL text.
