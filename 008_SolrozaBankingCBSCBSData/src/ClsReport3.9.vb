@@ -33,8 +33,7 @@ Partial Public Class clsReport3
             ' have none.
             If BrCode <> 0 Then
                 sqlStr = " and branchcode =" & BrCode
-                ' The "1" variants filter on accountnumber instead of acno, for the ICC table on
-                ' SQL Server.
+                ' The "1" variants filter on accountnumber instead of acno, for the ICC table.
                 SqlStr1 = " and branchcode =" & BrCode
                 sqlWhere = " where branchcode =" & BrCode
                 SqlWhere1 = " where branchcode =" & BrCode
@@ -140,11 +139,11 @@ Partial Public Class clsReport3
             ' sub-query appends the "and" filter after its date condition.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 Temp = " select 'ICC' as ind, a.cnt,a.amt,x.totc as tot,y.totc,z.totr " & _
-                 " From (select count(*) as Totc,branchcode from obc " & sqlWhere & " group by branchcode) x, " & _
-                 " (select count(*) as totc,branchcode from obc " & sqlWhere & " group by branchcode) y, " & _
-                 " (select sum(billamount) as totr, branchcode from obc " & sqlWhere & " group by branchcode) z, " & _
-                 " (select a.branchcode,count(*) as cnt,sum(a.billamount) as amt from obc a " & _
-                 " where a.realisedate ='" & GetDateStringForSQL(stDate, False) & "' " & sqlStr & _
+                 " From (select count(*) as Totc,branchcode from ICC " & SqlWhere1 & " group by branchcode) x, " & _
+                 " (select count(*) as totc,branchcode from ICC " & SqlWhere1 & " group by branchcode) y, " & _
+                 " (select sum(CreditAmount) as totr, branchcode from ICC " & SqlWhere1 & " group by branchcode) z, " & _
+                 " (select a.branchcode,count(*) as cnt,sum(a.CreditAmount) as amt from ICC a " & _
+                 " where a.realisedate ='" & GetDateStringForSQL(stDate, False) & "' " & SqlStr1 & _
                  " group by a.branchcode) a" & _
                  " Where x.branchcode = y.branchcode And y.branchcode = z.branchcode  and z.branchcode = a.branchcode (+) " & _
                  " union all" & _
