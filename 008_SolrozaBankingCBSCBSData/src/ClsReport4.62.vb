@@ -65,13 +65,13 @@ Partial Public Class clsReport4
                         StrQuery.Append(" and b.trndate in (Select Min(b1.TrnDate) from balances b1 where b1.branchcode=b.branchcode and b1.acno=b.acno and b1.trndate > '" & GetDateStringForSQL(mDtpFor, False) & "' )), (select b.ClosingBalance from balances b where b.acno = a.Acno and b.branchcode = " & mbranchcode)
                         StrQuery.Append(" and b.trndate = '" & GetDateStringForSQL(mDtpFor, False) & "')),sum(am.ClearBalance)) as balance ,sum(lm.Amount) as LimiteAmount ")
                         StrQuery.Append(" from accounts a ")
-                        StrQuery.Append(" , accountmaster am  , LimitAccount lm  ")
+                        StrQuery.Append(" , accountmaster am  , (select Acno,sum(Amount) as Amount from LimitAccount where status <> 9 group by Acno  )  lm  ")
                         StrQuery.Append(" where  am.acno = a.acno  and a.acno = lm.acno(+) and a.customernumber = " & mCustID & " and a.branchcode = " & mbranchcode & " and a.BaseType = 5 and " & GetIsNullForSQL() & "(a.status,0) <> 9 ")
                         If bankWiseClosingRep = 0 Then StrQuery.Append(" and a.actype in ( " & BuildAcTypeList(mAcType) & ") ")
                         ' customer is filtered to one code and joined to every row, so each type
                         ' row carries the customer's code and name. (+) marks the Oracle outer
                         ' join on account type.
-                        StrQuery.Append(" Group By  a.actype ,a.Acno ) g , accounttype at   ,customer c where at.Code = g.actype(+) and c.Code = " & mCustID & " ")
+                        StrQuery.Append(" Group By  a.actype ,a.Acno ) g , accounttype at   ,customer c where at.Code(+) = g.actype and c.Code = " & mCustID & " ")
                         ' Only account types whose isborrowertype is 0 or null and whose
                         ' borroweractype is set are listed.
                         StrQuery.Append(" and NVL(at.isborrowertype,0) = 0 and NVL(at.borroweractype,0) <> 0 ")
@@ -118,7 +118,7 @@ Partial Public Class clsReport4
                         ' gives 100000*10*30/36500 = 821.92.
                         StrQuery.Append(" ,im.Rate1,((sum(g.balance)*eefcaper*" & mtotdays & ")/36500) TotNetInterest ")
                         StrQuery.Append(" from ")
-                        StrQuery.Append(" (select a.actype,a.acno")
+                        StrQuery.Append(" (select a.actype,a.acno,a.eefcaper")
                         StrQuery.Append(" ,NVL(NVL((select b.OpeningBalance from balances b where b.acno = a.Acno and b.branchcode = " & mbranchcode)
                         StrQuery.Append(" and b.trndate in (Select Min(b1.TrnDate) from balances b1 where b1.branchcode=b.branchcode and b1.acno=b.acno and b1.trndate > '" & GetDateStringForSQL(mDtpFor, False) & "' )), (select b.ClosingBalance from balances b where b.acno = a.Acno and b.branchcode = " & mbranchcode)
                         StrQuery.Append(" and b.trndate = '" & GetDateStringForSQL(mDtpFor, False) & "')),sum(am.ClearBalance)) as balance ")
@@ -126,13 +126,13 @@ Partial Public Class clsReport4
                         StrQuery.Append(" inner join accountmaster am on am.acno = a.acno ")
                         StrQuery.Append(" where a.customernumber = " & mCustID & " and a.branchcode = " & mbranchcode & " and a.BaseType = 5 and " & GetIsNullForSQL() & "(a.status,0) <> 9  ")
                         If bankWiseClosingRep = 0 Then StrQuery.Append("and a.actype in ( " & BuildAcTypeList(mAcType) & " ) ")
-                        StrQuery.Append(") g  , accounttype at ,  ")
+                        StrQuery.Append(" Group By  a.actype ,a.Acno ,a.eefcaper ) g  , accounttype at ,  ")
                         ' This is an inner join, so only accounts with a ratetype 2 row in
                         ' IntRateMaster for this branch reach the Oracle advice.
                         StrQuery.Append(" IntRateMaster im  ,customer c where at.Code = g.actype(+) and c.Code = " & mCustID & " and im.Acno = g.acno and im.ratetype = 2 and im.BranchCode = " & mbranchcode & " ")
                         StrQuery.Append(" and NVL(at.isborrowertype,0) = 0 and NVL(at.borroweractype,0) <> 0 ")
                         If bankWiseClosingRep = 1 Then StrQuery.Append(" and NVL(balance,0) <> 0 ")
-                        StrQuery.Append(" group by c.code,c.Name,at.code,at.AccountName,im.Rate1,at.NoofAutomaticRenewal ")
+                        StrQuery.Append(" group by c.code,c.Name,at.code,at.AccountName,im.Rate1,eefcaper,at.NoofAutomaticRenewal ")
                         StrQuery.Append(" order by at.code,at.NoofAutomaticRenewal ")
                     Else
                         If mDtpFor = mworkingdate Then
