@@ -64,8 +64,8 @@ Partial Public Class ClsReportBr1
     End Function
     ''' <summary>
     ''' Builds the non-TD statement from report 9003, with its three subreports named including
-    ''' ".rpt". All bindings and stamps share one swallowed Try. A failure on any one skips the
-    ''' rest, and the partly filled report is still returned.
+    ''' ".rpt". A subreport binding failure is rethrown. The stamps share one swallowed Try. A
+    ''' failure on any one skips the rest, and the partly filled report is still returned.
     ''' </summary>
     Public Function getNONTDPartyStmt(ByVal Dt As DataTable, ByVal DtCust As DataTable, ByVal DtLmt As DataTable,
                                    ByVal DtInt As DataTable, ByVal FDt As Date, ByVal TDt As Date,
@@ -78,10 +78,10 @@ Partial Public Class ClsReportBr1
             If clsRpt.GetReport(9003, EnumClass.RptFileTypeEnum.CBO, True) = True Then
                 clsRpt.m_Report.Database.Tables(0).SetDataSource(Dt)
                 With clsRpt.m_Report
+                    .Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtCust)
+                    .Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtLmt)
+                    .Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtInt)
                     Try
-                        .Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtCust)
-                        .Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtLmt)
-                        .Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(DtInt)
                         CType(clsRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("tBoxBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                         ' The title text starts with a space and has no space between "To" and the
                         ' colon.
@@ -248,10 +248,10 @@ Partial Public Class ClsReportBr1
                 clsrpt.m_Report.Database.Tables(0).SetDataSource(rs)
 
                 With clsrpt
+                    .m_Report.Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rscust)
+                    .m_Report.Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rslmt)
+                    .m_Report.Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rsint)
                     Try
-                        .m_Report.Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rscust)
-                        .m_Report.Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rslmt)
-                        .m_Report.Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rsint)
 
                         CType(clsrpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("tBoxBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                         CType(clsrpt.m_Report.ReportDefinition.Areas("GroupHeaderArea1").Sections(0).ReportObjects("tBoxReportTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Statement of Accounts "
@@ -299,6 +299,7 @@ Partial Public Class ClsReportBr1
                 Attach = Nothing
             End If
             If mailobj IsNot Nothing Then
+                mailobj.Dispose()
                 mailobj = Nothing
             End If
         End Try
@@ -315,13 +316,13 @@ Partial Public Class ClsReportBr1
             If clsrpt.GetReport(9003, EnumClass.RptFileTypeEnum.CBO, True) = True Then
                 clsrpt.m_Report.Database.Tables(0).SetDataSource(rs)
                 With clsrpt
+                    .m_Report.Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rscust)
+                    .m_Report.Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rslmt)
+                    .m_Report.Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rsint)
+                    ' This sits outside the swallowed Try. If the named subreport is absent,
+                    ' the error is rethrown through the outer handler.
+                    If Not rsJoint Is Nothing Then .m_Report.Subreports("JointNamePartyInkjet.rpt").Database.Tables(0).SetDataSource(rsJoint)
                     Try
-                        .m_Report.Subreports("CustAddBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rscust)
-                        .m_Report.Subreports("LimitDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rslmt)
-                        .m_Report.Subreports("IntRateDetailsBrForInkjetA4.rpt").Database.Tables(0).SetDataSource(rsint)
-                        ' This sits inside the swallowed Try. If the named subreport is absent,
-                        ' the remaining header and footer stamps are skipped without an error.
-                        If Not rsJoint Is Nothing Then .m_Report.Subreports("JointNamePartyInkjet.rpt").Database.Tables(0).SetDataSource(rsJoint)
                         CType(clsrpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("tBoxBankTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                         CType(clsrpt.m_Report.ReportDefinition.Areas("GroupHeaderArea1").Sections(0).ReportObjects("tBoxReportTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Statement of Accounts "
                         CType(clsrpt.m_Report.ReportDefinition.Areas("GroupFooterArea1").Sections(0).ReportObjects("tBoxBankName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gBankName
