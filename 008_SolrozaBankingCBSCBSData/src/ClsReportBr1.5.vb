@@ -209,6 +209,8 @@ Partial Public Class ClsReportBr1
 
                     If m_Rs.Rows.Count <= 0 Then
                         blndata = False
+                        m_Report.m_Report.Close()
+                        m_Report.m_Report.Dispose()
                         Exit Function
                     End If
 
@@ -252,8 +254,14 @@ Partial Public Class ClsReportBr1
                             & " A/c No Between " & StAcno & " to " & EnAcno
 
                     End With
+                Else
+                    blndata = False
+                    Exit Function
                 End If
 
+            Else
+                blndata = False
+                Exit Function
             End If
 
             With m_Report.m_Report
@@ -405,6 +413,9 @@ Partial Public Class ClsReportBr1
 
                     End Try
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
 
             blndata = True
@@ -491,6 +502,9 @@ Partial Public Class ClsReportBr1
 
                     End Try
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
 
             blndata = True
@@ -560,6 +574,9 @@ Partial Public Class ClsReportBr1
 
                     End Try
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
 
             blndata = True
@@ -619,6 +636,9 @@ Partial Public Class ClsReportBr1
 
                     End Try
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
 
             blndata = True
