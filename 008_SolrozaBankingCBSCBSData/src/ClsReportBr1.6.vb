@@ -106,7 +106,7 @@ Partial Public Class ClsReportBr1
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtBrName"), TextObject).Text = branchname
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtReptitle"), TextObject).Text = "FD Interest Transfer Report For The Date Between " & varfrmdate.ToString(SQLDATEFORMAT(False)) & " And " & varToDate.ToString(SQLDATEFORMAT(False))
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & "/" & terminalid
-                    CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Today).ToString("hh:mm:ss")
+                    CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Now).ToString("hh:mm:ss")
                 Catch ex As Exception
                 End Try
             End If
@@ -165,7 +165,7 @@ Partial Public Class ClsReportBr1
 
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & "/" & terminalid
 
-                    CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Today).ToString("hh:mm:ss")
+                    CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Now).ToString("hh:mm:ss")
                 Catch ex As Exception
                 End Try
             End If
@@ -214,7 +214,7 @@ Partial Public Class ClsReportBr1
                     CType(clsCallReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
                     CType(clsCallReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Clering Ascii Register AS on Date " & mworkingdate.ToString(SQLDATEFORMAT(False))
                     CType(clsCallReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects("txtUserId"), TextObject).Text = userid & "/" & TerminalNub
-                    CType(clsCallReport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & mworkingdate.ToString("dd/MMM/yyyy") & " Time : " & Today.ToString("hh:mm:ss")
+                    CType(clsCallReport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & mworkingdate.ToString("dd/MMM/yyyy") & " Time : " & Now.ToString("hh:mm:ss")
                 Catch ex As Exception
 
                 End Try
