@@ -45,7 +45,7 @@ Partial Public Class ClsReportBr1
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' Oracle has no TOP, so RowNum below pNoOf + 1 caps the rows, e.g. pNoOf
                         ' 10 allows RowNum 1 to 10.
-                        StrQuery = "select A.CustomerNumber as Acno, sum(d.DepositAmount) as a1 ,A.Name  from Accounts A, Depositmaster D where A.AcNo = D.AcNo and " & GetIsNullForSQL() & "(d.Status,0) <> 9 and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "' " & strBrCode & " And RowNum < " & (pNoOf + 1) & " Group By A.CustomerNumber, A.Name order by sum(D.DepositAmount) Desc "
+                        StrQuery = "select * from (select A.CustomerNumber as Acno, sum(d.DepositAmount) as a1 ,A.Name  from Accounts A, Depositmaster D where A.AcNo = D.AcNo and " & GetIsNullForSQL() & "(d.Status,0) <> 9 and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "' " & strBrCode & " Group By A.CustomerNumber, A.Name order by sum(D.DepositAmount) Desc ) where RowNum < " & (pNoOf + 1)
                     Else
                         StrQuery = "select top " & (pNoOf) & " A.CustomerNumber as Acno, sum(d.DepositAmount) as a1 ,A.Name  from Accounts A, Depositmaster D where A.AcNo = D.AcNo and " & GetIsNullForSQL() & "(d.Status,0) <> 9 and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "' " & strBrCode & " Group By A.CustomerNumber, A.Name order by sum(D.DepositAmount) Desc "
                     End If
@@ -70,10 +70,10 @@ Partial Public Class ClsReportBr1
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                         ' a2 sums the customer's limit amounts whose status is not 9. A.acno is in
                         ' the GROUP BY so the correlated subquery may use it.
-                        StrQuery = "select A.CustomerNumber as CustNo, A.Name, sum(AM.ClearBalance) as a1 , " & _
+                        StrQuery = "select * from (select A.CustomerNumber as CustNo, A.Name, sum(AM.ClearBalance) as a1 , " & _
                                    " (Select Sum(L.amount) from LimitAccount L Where L.acno =A.acno and " & GetIsNullForSQL() & "(L.status,0) <>9) a2 " & _
                                    " from AccountMaster AM, Accounts A where AM.AcNo = A.AcNo And A.basetype in (4,5) and " & GetIsNullForSQL() & "(A.status,0) <> 9  and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "' " & strBrCode & _
-                                   " and rownum < " & (pNoOf + 1) & " group by A.acno ,A.CustomerNumber, A.Name order by sum(AM.ClearBalance) Asc"
+                                   " group by A.acno ,A.CustomerNumber, A.Name order by sum(AM.ClearBalance) Asc) where rownum < " & (pNoOf + 1)
                     Else
                         ' The ascending sort puts the smallest balances first, so the most
                         ' negative balances head the list.
@@ -99,10 +99,10 @@ Partial Public Class ClsReportBr1
                     ' the ranking query below.
                     TotalAmount = Val(ExecuteScalar("select sum(AM.overdue5) as DepAmount from loandetails AM, Accounts A where AM.AcNo = A.AcNo And A.basetype in (4,5) and " & GetIsNullForSQL() & "(A.status,0) <> 9  and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "'  " & strBrCode & "", True) & "")
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                        StrQuery = "select A.CustomerNumber as CustNo, A.Name, sum(AM.overdue5) as a1 , " & _
+                        StrQuery = "select * from (select A.CustomerNumber as CustNo, A.Name, sum(AM.overdue5) as a1 , " & _
                                     " (Select Sum(L.amount) from LimitAccount L Where L.acno =A.acno and " & GetIsNullForSQL() & "(L.status,0) <>9) a2 " & _
                                     " from loandetails AM, Accounts A where AM.AcNo = A.AcNo And A.basetype in (4,5) and " & GetIsNullForSQL() & "(A.status,0) <> 9  and UPPER(A.CurrencyCode) = '" & pCurrencyCode & "' " & strBrCode & _
-                                    " and rownum < " & (pNoOf + 1) & " group by A.acno ,A.CustomerNumber, A.Name order by sum(AM.overdue5) desc"
+                                    " group by A.acno ,A.CustomerNumber, A.Name order by sum(AM.overdue5) desc) where rownum < " & (pNoOf + 1)
                     Else
                         StrQuery = "select Top " & (pNoOf) & " A.CustomerNumber as CustNo, A.Name, sum(AM.overdue5) as a1 , " & _
                                     "(Select Sum(L.amount) from LimitAccount L Where L.acno =A.acno and " & GetIsNullForSQL() & "(L.status,0) <>9) " & _
