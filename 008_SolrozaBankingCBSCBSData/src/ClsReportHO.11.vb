@@ -125,8 +125,8 @@ Partial Public Class ClsReportHO
                             strqry = strqry & "NO "
                         End If
 
-                        strqry = strqry & GetSpace(5) & "Debit Bal. Transfer To HO : "
                     End If
+                    strqry = strqry & GetSpace(5) & "Debit Bal. Transfer To HO : "
 
                     If Not IsDBNull(.Rows(0)("DrBalanceTransferToGL")) Then
                         If .Rows(0)("DrBalanceTransferToGL") = 1 Then
@@ -134,11 +134,10 @@ Partial Public Class ClsReportHO
                         Else
                             strqry = strqry & "NO "
                         End If
-                        strqry = strqry & GetSpace(5) & "IBIT Transaction Code From Table : "
                     End If
+                    strqry = strqry & GetSpace(5) & "IBIT Transaction Code From Table : "
                     ' This block writes the first row of HO flags and starts the next row.
-                    ' When IBITAsperTable is null, the earlier text is not written here and
-                    ' carries into the following row.
+                    ' The row is written even when IBITAsperTable is null.
                     If Not IsDBNull(.Rows(0)("IBITAsperTable")) Then
                         If .Rows(0)("IBITAsperTable") = 1 Then
                             strqry = strqry & "YES"
@@ -146,10 +145,10 @@ Partial Public Class ClsReportHO
                             strqry = strqry & "NO "
                         End If
 
-                        blnStringToRs = StringToRs(dtable, strqry)
-
-                        strqry = GetSpace(5) & "Lapse BC Transfer To HO  : "
                     End If
+                    blnStringToRs = StringToRs(dtable, strqry)
+
+                    strqry = GetSpace(5) & "Lapse BC Transfer To HO  : "
 
                     If Not IsDBNull(.Rows(0)("LapseBCTransferToHO")) Then
                         If .Rows(0)("LapseBCTransferToHO") = 1 Then
@@ -158,27 +157,27 @@ Partial Public Class ClsReportHO
                             strqry = strqry & "NO "
                         End If
 
-                        strqry = strqry & GetSpace(5) & "Generate COT Transactions : "
                     End If
+                    strqry = strqry & GetSpace(5) & "Generate COT Transactions : "
                     If Not IsDBNull(.Rows(0)("GenerateCOTTrn")) Then
                         If .Rows(0)("GenerateCOTTrn") = 1 Then
                             strqry = strqry & "YES"
                         Else
                             strqry = strqry & "NO "
                         End If
-                        strqry = strqry & GetSpace(5) & "Inter Branch Remittance(IBR) On Line Printing : "
                     End If
+                    strqry = strqry & GetSpace(5) & "Inter Branch Remittance(IBR) On Line Printing : "
 
-                    ' The second row of flags is only written when IBRPrinting is non-null.
+                    ' The second row of flags is written even when IBRPrinting is null.
                     If Not IsDBNull(.Rows(0)("IBRPrinting")) Then
                         If .Rows(0)("IBRPrinting") = 1 Then
                             strqry = strqry & "YES"
                         Else
                             strqry = strqry & "NO "
                         End If
-                        blnStringToRs = StringToRs(dtable, strqry)
 
                     End If
+                    blnStringToRs = StringToRs(dtable, strqry)
 
 
                     blnStringToRs = StringToRs(dtable, "")
@@ -244,14 +243,13 @@ Partial Public Class ClsReportHO
 
                     blnStringToRs = StringToRs(dtable, "")
 
-                    ' These fields read ClearingType2GLAc and ClearingType3GLAc, the same
-                    ' columns shown under types 2 and 3 above.
+                    ' These fields read ReturnChgPLAc and BillsRecvGLAc.
                     strqry = GetSpace(5) & "Home : " & _
                         Strings.Right(GetSpace(15) & IIf(IsDBNull(.Rows(0)("HomeClgGLAc")), "", .Rows(0)("HomeClgGLAc")), 15) & GetSpace(10) & _
                         "Return : " & _
-                        Strings.Right(GetSpace(15) & IIf(IsDBNull(.Rows(0)("ClearingType2GLAc")), "", .Rows(0)("ClearingType2GLAc")), 15) & GetSpace(10) & _
+                        Strings.Right(GetSpace(15) & IIf(IsDBNull(.Rows(0)("ReturnChgPLAc")), "", .Rows(0)("ReturnChgPLAc")), 15) & GetSpace(10) & _
                         "Bill Root GL A/c No : " & _
-                        Strings.Right(GetSpace(15) & IIf(IsDBNull(.Rows(0)("ClearingType3GLAc")), "", .Rows(0)("ClearingType3GLAc")), 15) & GetSpace(10)
+                        Strings.Right(GetSpace(15) & IIf(IsDBNull(.Rows(0)("BillsRecvGLAc")), "", .Rows(0)("BillsRecvGLAc")), 15) & GetSpace(10)
                     blnStringToRs = StringToRs(dtable, strqry)
                     blnStringToRs = StringToRs(dtable, "")
 
