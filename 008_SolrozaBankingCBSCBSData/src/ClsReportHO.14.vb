@@ -94,7 +94,7 @@ Partial Public Class ClsReportHO
                 strLine = "ChequeBook Charges PL A/c No : " & Left(IIf(IsDBNull(rsPara("ChequeIssuedChargesAccount")), "", rsPara("ChequeIssuedChargesAccount") & GetSpace(15)), 15) & GetSpace(18) & "Statement Print Charges PL A/c No : " & Left(IIf(IsDBNull(rsPara("StatementChargeAccount")), "", rsPara("StatementChargeAccount") & GetSpace(15)), 15)
                 blnFlgData = StringToRs(rs, strLine)
 
-                strLine = "Ag. Clg. Overdrawn Charges PL A/c No : " & Left(IIf(IsDBNull(rsPara("AgClgOverDrawnChargesAccount")), "", rsPara("AgClgOverDrawnChargesAccount") & GetSpace(15)), 15) & "Tax Receivable GL A/c No : " & Left(IIf(IsDBNull(rsPara("TaxOnDrIntGLAc")), "", rsPara("TaxOnDrIntGLAc") & GetSpace(15)), 15)
+                strLine = "Ag. Clg. Overdrawn Charges PL A/c No : " & Left(IIf(IsDBNull(rsPara("AgClgOverDrawnChargesAccount")), "", rsPara("AgClgOverDrawnChargesAccount") & GetSpace(15)), 15) & GetSpace(10) & "Tax Receivable GL A/c No : " & Left(IIf(IsDBNull(rsPara("TaxOnDrIntGLAc")), "", rsPara("TaxOnDrIntGLAc") & GetSpace(15)), 15)
                 blnFlgData = StringToRs(rs, strLine)
 
 
@@ -109,6 +109,7 @@ Partial Public Class ClsReportHO
                 StringToRs(rs, Replace(GetSpace(FindLen(strLine)), " ", "-"))
                 intOpCode = 5
 
+                strLine = ""
                 If Not IsDBNull(rsPara("ChargesCalculationAtAcClosing")) Then
                     ' Only a stored 1 prints YES; any other non-null value prints NO.
                     strLine = "Charges Calculation At A/c Closing : " & IIf(rsPara("ChargesCalculationAtAcClosing") = 1, "YES", "NO ")
@@ -126,6 +127,7 @@ Partial Public Class ClsReportHO
                 End If
                 blnFlgData = StringToRs(rs, strLine)
 
+                strLine = ""
                 If Not IsDBNull(rsPara("CustodyCharges")) Then
                     strLine = "Custody Charges : " & IIf(rsPara("CustodyCharges") = 1, "YES", "NO ")
                 End If
@@ -177,6 +179,7 @@ Partial Public Class ClsReportHO
                 strLine = "Credit Other Limit : " & Right(IIf(IsDBNull(rsPara("CrOtherLimit")), "", rsPara("CrOtherLimit")), 15) & GetSpace(26) & "Debit Other Limit : " & Right(IIf(IsDBNull(rsPara("DrOtherLimit")), "", rsPara("DrOtherLimit")), 15)
                 blnFlgData = StringToRs(rs, strLine)
 
+                strLine = ""
                 If Not IsDBNull(rsPara("FirstEntryCashAllowed")) Then
                     ' "NO " keeps its trailing space so both answers take three columns, and the
                     ' fixed gap after them still lands on column 62.
@@ -186,6 +189,7 @@ Partial Public Class ClsReportHO
                 blnFlgData = StringToRs(rs, strLine)
 
 
+                strLine = ""
                 If Not IsDBNull(rsPara("FirstEntryClgAllowed")) Then
                     strLine = "First Entrty Clearing Allow : " & IIf(rsPara("FirstEntryClgAllowed") = 1, "YES", "NO ")
                 End If
@@ -193,6 +197,7 @@ Partial Public Class ClsReportHO
                 blnFlgData = StringToRs(rs, strLine)
 
 
+                strLine = ""
                 If Not IsDBNull(rsPara("FirstEntryTrfAllowed")) Then
                     strLine = "First Entry Transfer Allow : " & IIf(rsPara("FirstEntryTrfAllowed") = 1, "YES", "NO ")
                 End If
