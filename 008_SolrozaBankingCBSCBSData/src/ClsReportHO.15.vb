@@ -104,7 +104,7 @@ Partial Public Class ClsReportHO
                             StringToRs(rstemp, recData)
                             recData = "Maximum Cash DD Amount For PAN Number : " & GetNumStr(rspara(i)("PANforCashAmount") & "", 2, 15) & GetSpace(5) & "Dafault DD Cancel Charges : " & GetNumStr(rspara(i)("CancelCharges") & "", 2, 15)
                             StringToRs(rstemp, recData)
-                            recData = "Generate Today Cancel DD Entry : " & IIf(IsDBNull(rspara(i)("GenerateCancelEntry")), "Y", "N") & GetSpace(3)
+                            recData = "Generate Today Cancel DD Entry : " & IIf(Not IsDBNull(rspara(i)("GenerateCancelEntry")) AndAlso rspara(i)("GenerateCancelEntry") <> 0, "Y", "N") & GetSpace(3)
                             If Not IsDBNull(rspara(i)("BranchwiselimitCheck")) Then
                                 recData = recData & "BranchWise Limit Check : " & IIf(rspara(i)("BranchwiselimitCheck") = True, "Y", "N") & GetSpace(3)
                             End If
