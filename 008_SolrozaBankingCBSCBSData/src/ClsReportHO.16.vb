@@ -91,6 +91,7 @@ found1:
                         StringToRs(dtPrn, tempStr)
 
                         I = 5
+                        tempStr = ""
                         If Not IsDBNull(rowData("DDProtectionNo")) Then
                             tempStr = "DD No.     : " & GetNumStr(rowData("DDProtectionNo") & "", 0, 10) & GetSpace(5)
                         End If
@@ -103,6 +104,7 @@ found1:
 
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("AdviceNo")) Then
                             tempStr = "Advice No. : " & GetNumStr(rowData("AdviceNo") & "", 0, 7) & GetSpace(5)
                         End If
@@ -125,6 +127,7 @@ found1:
 
                         I = 5
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("WorkingDate")) Then
                             tempStr = "Working Date : " & IIf(IsDBNull(rowData("WorkingDate")), GetSpace(10), rowData("WorkingDate")) & GetSpace(5)
                         End If
@@ -139,6 +142,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("MaxSlipWithdraw")) Then
                             tempStr = "Max Slip Withdrawal : " & GetNumStr(rowData("MaxSlipWithdraw") & "", 2, 17) & GetSpace(5)
                         End If
@@ -153,6 +157,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("BrType")) Then
                             tempStr = "Branch Type : " & GetNumStr(rowData("BrType") & "", 0, 3) & GetSpace(5)
                         End If
@@ -167,6 +172,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("ChequeBookStock")) Then
                             tempStr = ("Maintain ChequeBook Stock : ") & IIf((rowData("ChequeBookStock") & "") = True, "Y", "N") & GetSpace(5)
                         End If
@@ -175,6 +181,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("CityCode")) Then
                             tempStr = "City Code : " & GetNumStr(rowData("CityCode") & "", 0, 3) & GetSpace(5)
                         End If
@@ -189,6 +196,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("RBIClearingCode")) Then
                             tempStr = "RBI Clg. Code : " & GetNumStr(rowData("RBIClearingCode") & "", 0, 9) & GetSpace(5)
                         End If
@@ -203,6 +211,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("TimeSting")) Then
                             tempStr = "Branch Time : " & rowData("TimeSting") & GetSpace(55 - FindLen(rowData("TimeSting") & ""))
                         End If
@@ -211,6 +220,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("SystemLock")) Then
                             tempStr = "System Lock : " & GetNumStr(rowData("SystemLock") & "", 0, 3) & GetSpace(5)
                         End If
@@ -235,6 +245,7 @@ found1:
                         StringToRs(dtPrn, tempStr)
 
                         I = 5
+                        tempStr = ""
                         If Not IsDBNull(rowData("BrWiseClgApplicable")) Then
                             tempStr = ("BranchWise Clearing Applicable : ") & IIf(Trim(rowData("BrWiseClgApplicable")) = "1", "Y", "N") & GetSpace(2) & GetSpace(5)
                         End If
@@ -246,6 +257,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("InwardClgWithChqNo")) Then
                             tempStr = ("Inward Clearing With Cheque No : ") & IIf(Trim(rowData("InwardClgWithChqNo")) = "1", "Y", "N") & GetSpace(2) & GetSpace(5)
                         End If
@@ -258,6 +270,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("HomeClgHODrSchdNo")) Then
                             tempStr = "Home Clearing HO Dr. Schedule No : " & GetNumStr(rowData("HomeClgHODrSchdNo") & "", 0, 10) & GetSpace(5)
                         End If
@@ -269,6 +282,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("ClgPresentationDate")) Then
                             tempStr = "Clearing Presentation Date : " & IIf(IsDBNull(rowData("ClgPresentationDate")), GetSpace(10), rowData("ClgPresentationDate") & "") & GetSpace(5)
                         End If
@@ -280,6 +294,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("MICRFloppyBankCode")) Then
                             tempStr = "MICR Clg. Floppy Bank Code : " & GetNumStr(rowData("MICRFloppyBankCode") & "", 0, 4) & GetSpace(5)
                         End If
@@ -291,6 +306,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("OutWdHomeClgBrCode")) Then
                             tempStr = ("Outward Home Clg. Branch Code : ") & rowData("OutWdHomeClgBrCode") & GetSpace(15 - FindLen(rowData("OutWdHomeClgBrCode") & ""))
                         End If
@@ -302,6 +318,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("CrClgChqRetPerc")) Then
                             tempStr = ("Cr. Clg. Cheque Return (%) : ") & GetNumStr(rowData("CrClgChqRetPerc") & "", 2, 15) & GetSpace(5)
                         End If
@@ -310,6 +327,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("CrClgChqRetMaxAmt")) Then
                             tempStr = ("Cr. Clg. Cheque Retur Max. Amount : ") & GetNumStr(rowData("CrClgChqRetMaxAmt") & "", 2, 19) & GetSpace(5)
                         End If
@@ -318,6 +336,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("OutWdClgRecordAppend")) Then
                             tempStr = "Outward Clearing Record Append : " & IIf(Trim(rowData("OutWdClgRecordAppend")) = "1", "Y", "N") & GetSpace(2)
                         End If
@@ -329,6 +348,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("SelfBranchClg")) Then
                             tempStr = ("Self Branch Clg. : ") & GetNumStr(rowData("SelfBranchClg") & "", 0, 4) & GetSpace(5)
                         End If
@@ -347,6 +367,7 @@ found1:
                         StringToRs(dtPrn, tempStr)
 
                         I = 5
+                        tempStr = ""
                         If Not IsDBNull(rowData("CoreBankingStatus")) Then
                             tempStr = "Core Banking Status : " & IIf(Val(rowData("CoreBankingStatus") & "") = 1, "Y", "N") & GetSpace(5)
                         End If
@@ -358,6 +379,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("ParentBranch")) Then
                             tempStr = ("Parent Branch : ") & GetNumStr(rowData("ParentBranch") & "", 0, 5) & GetSpace(5)
                         End If
@@ -370,6 +392,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("AllowDueDateChange")) Then
 
                             tempStr = ("Allow Due Date Change : ") & IIf(Val(rowData("AllowDueDateChange") & "") = 1, "Y", "N") & GetSpace(5)
@@ -382,6 +405,7 @@ found1:
                         End If
                         StringToRs(dtPrn, tempStr)
 
+                        tempStr = ""
                         If Not IsDBNull(rowData("HODesignatedStatus")) Then
                             tempStr = ("HO Designed Status : ") & IIf(Val(rowData("HODesignatedStatus") & "") = 1, "Y", "N") & GetSpace(5)
                         End If
@@ -399,7 +423,7 @@ found1:
                 End If
             End If
 
-            If dt.Rows.Count <= 0 Then
+            If IsNothing(dt) OrElse dt.Rows.Count <= 0 Then
 
                 blndata = False
                 Return Nothing
