@@ -25,7 +25,7 @@ Partial Public Class ClsReportHO
             End If
         End If
         If (TotLen + 1) < FindLen(strValue) Then
-            Str = GetSpace(FindLen(strValue))
+            Str = strValue
         Else
             Str = GetSpace(TotLen + 1 - FindLen(strValue)) + strValue
         End If
@@ -81,10 +81,12 @@ Partial Public Class ClsReportHO
                         RecordNo = 2
                         DrTmp = DtParameter.Select("baseType =" & StrTemp)
                         For I = 0 To DrTmp.Length - 1
+                            mBaseTyp = ""
                             If Not IsDBNull(DrTmp(I)("Description")) Then
                                 mBaseTyp = "Description : " & DrTmp(I)("Description") & GetSpace((55 - FindLen(DrTmp(I)("Description") & "")))
                             End If
                             StringToRs(DtReport, mBaseTyp)
+                            mBaseTyp = ""
                             If Not IsDBNull(DrTmp(I)("SeriesFrom")) Then
                                 mBaseTyp = "Start Series No.   : " & GetNumStr(DrTmp(I)("SeriesFrom") & "", 0, 10) & GetSpace(5)
                             End If
@@ -92,6 +94,7 @@ Partial Public Class ClsReportHO
                                 mBaseTyp = mBaseTyp & "End Series No. : " & GetNumStr(DrTmp(I)("SeriesTo") & "", 0, 10)
                             End If
                             StringToRs(DtReport, mBaseTyp)
+                            mBaseTyp = ""
                             If Not IsDBNull(DrTmp(I)("CurrentSeriesNo")) Then
                                 mBaseTyp = "Current Series No. : " & GetNumStr(DrTmp(I)("CurrentSeriesNo") & "", 0, 10) & GetSpace(5)
                             End If
@@ -387,7 +390,7 @@ Partial Public Class ClsReportHO
                     End If
                 End If
             End With
-            If DtReport.Rows.Count > 0 Then
+            If Not IsNothing(DtParameter) AndAlso DtParameter.Rows.Count > 0 Then
                 If clsReport.GetReport(10022, RptFileTypeEnum.Crystal, True) Then
                     clsReport.m_Report.Database.Tables(0).SetDataSource(DtReport)
                     Try
