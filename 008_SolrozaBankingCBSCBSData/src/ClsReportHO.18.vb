@@ -92,16 +92,15 @@ Partial Public Class ClsReportHO
                                 mSubTitle = mSubTitle & IIf(dr(i)("AdvanceAc") & "" = True, "Y", "N") & GetSpace(5) & _
                                             "Loan Account : "
                             End If
-                            StringToRs(dt, mSubTitle)
 
                             If IsDBNull(dr(i)("LoanAc")) = False Then
                                 mSubTitle = mSubTitle & IIf(dr(i)("LoanAc") & "" = True, "Y", "N")
                             End If
+                            StringToRs(dt, mSubTitle)
                             If IsDBNull(dr(i)("Locker")) = False Then
                                 mSubTitle = "Locker         : " & IIf(dr(i)("Locker") & "" = True, "Y", "N") & GetSpace(5) & _
                                             "Fixed Account   : "
                             End If
-                            StringToRs(dt, mSubTitle)
 
                             If IsDBNull(dr(i)("FixedAc")) = False Then
                                 mSubTitle = mSubTitle & IIf(dr(i)("FixedAc") & "" = True, "Y", "N") & GetSpace(5)
@@ -112,6 +111,7 @@ Partial Public Class ClsReportHO
                             If IsDBNull(dr(i)("OBC")) = False Then
                                 mSubTitle = mSubTitle & "OBC          : " & IIf(dr(i)("OBC") & "" = True, "Y", "N")
                             End If
+                            StringToRs(dt, mSubTitle)
                             If IsDBNull(dr(i)("IBC")) = False Then
                                 mSubTitle = "IBC            : " & IIf(dr(i)("IBC") & "" = True, "Y", "N") & GetSpace(5)
                             End If
