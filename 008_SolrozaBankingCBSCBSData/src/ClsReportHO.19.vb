@@ -134,7 +134,7 @@ Partial Public Class ClsReportHO
                             Continue For
                         End If
 
-                        StringToRs(mDtOut, mStDetail)
+                        StringToRs(mDtOut, "Guarantee Type : " & mOldVal)
                         StringToRs(mDtOut, "")
                         mRowLen = 4
                         mTmpRow = mdtPara.Select(" GuaranteeType = '" & Replace(mOldVal, "'", "''") & "'")
@@ -163,7 +163,7 @@ Partial Public Class ClsReportHO
                 End With
             End If
 
-            If mDtOut.Rows.Count > 0 Then
+            If Not IsNothing(mdtPara) AndAlso mdtPara.Rows.Count > 0 Then
                 If objReport.GetReport(10022, EnumClass.RptFileTypeEnum.RPT, True) = True Then
 
                     objReport.m_Report.Database.Tables(0).SetDataSource(mDtOut)
@@ -239,7 +239,7 @@ Partial Public Class ClsReportHO
                 StringToRs(mDtOut, mStDetail)
             Next
 
-            If mDtOut.Rows.Count > 0 Then
+            If mdtPara.Rows.Count > 0 Then
                 If objReport.GetReport(10022, EnumClass.RptFileTypeEnum.RPT, True) = True Then
 
                     objReport.m_Report.Database.Tables(0).SetDataSource(mDtOut)
@@ -318,7 +318,7 @@ Partial Public Class ClsReportHO
                 StringToRs(mDtOut, mStDetail)
             Next
 
-            If mDtOut.Rows.Count > 0 Then
+            If mdtPara.Rows.Count > 0 Then
                 If objReport.GetReport(10022, EnumClass.RptFileTypeEnum.RPT, True) = True Then
 
                     objReport.m_Report.Database.Tables(0).SetDataSource(mDtOut)
