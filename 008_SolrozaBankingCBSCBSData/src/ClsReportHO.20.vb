@@ -140,10 +140,10 @@ Partial Public Class ClsReportHO
             If StAcNo > 0 AndAlso endAcNo > 0 Then
                 strSQL = strSQL & " And AC.AcNo between " & StAcNo & " And " & endAcNo
             End If
-            If Not IsDBNull(StDate) Then
+            If StDate <> Date.MinValue Then
                 strSQL = strSQL & " And mb.StartDate >= '" & Me.GetDateStringForSQL(StDate, False) & "' "
             End If
-            If Not IsDBNull(EndDate) Then
+            If EndDate <> Date.MinValue Then
                 strSQL = strSQL & " And mb.EndDate <= '" & Me.GetDateStringForSQL(EndDate, False) & "' "
             End If
 
