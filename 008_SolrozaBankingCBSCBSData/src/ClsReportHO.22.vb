@@ -79,13 +79,13 @@ Partial Public Class ClsReportHO
 
                         lCount = 2
 
-                        If RegionPrvStr = "" Then
+                        If RegionPrvStr Is Nothing Then
 
                             RegionPrvStr = drArray(i)("Region") & ""
 
                         Else
 
-                            If RegionPrvStr = drArray(i)("Region") Then
+                            If RegionPrvStr = drArray(i)("Region") & "" Then
 
                                 GoTo Next_Record_1
 
@@ -96,6 +96,8 @@ Partial Public Class ClsReportHO
                             End If
 
                         End If
+
+                        strOut = ""
 
                         If Not IsDBNull(drArray(i)("Region")) Then
 
@@ -111,7 +113,11 @@ Partial Public Class ClsReportHO
 
                         Call StringToRs(rs, strOut)
 
-                        drArray1 = rs1.Select("Region = " & RegionPrvStr)
+                        If RegionPrvStr = "" Then
+                            drArray1 = rs1.Select("Region IS NULL")
+                        Else
+                            drArray1 = rs1.Select("Region = " & RegionPrvStr)
+                        End If
 
                         For j = 0 To drArray1.Length - 1
 
@@ -141,6 +147,8 @@ Partial Public Class ClsReportHO
                             Call StringToRs(rs, "")
                             lCount = 7
 
+                            strOut = ""
+
                             If Not IsDBNull(drArray1(j)("RefDistCode")) Then
 
                                 strOut = "Ref Dist Code    :" & GetNumStr(drArray1(j)("RefDistCode") & "", 0, 4) & GetSpace(5)
@@ -166,6 +174,8 @@ Partial Public Class ClsReportHO
                             End If
 
                             Call StringToRs(rs, strOut)
+
+                            strOut = ""
 
                             If Not IsDBNull(drArray1(j)("TeleBankPh1")) Then
 
@@ -199,6 +209,8 @@ Partial Public Class ClsReportHO
 
                             Call StringToRs(rs, strOut)
 
+                            strOut = ""
+
                             If Not IsDBNull(drArray1(j)("MobileBankPh1")) Then
 
                                 strOut = "Mobile-Bank Ph   : " & drArray1(j)("MobileBankPh1") & GetSpace(21 - FindLen(drArray1(j)("MobileBankPh1") & ""))
@@ -230,6 +242,8 @@ Partial Public Class ClsReportHO
                             End If
 
                             Call StringToRs(rs, strOut)
+
+                            strOut = ""
 
                             If Not IsDBNull(drArray1(j)("ClgType1Lotsize")) Then
 
@@ -291,6 +305,8 @@ Partial Public Class ClsReportHO
 
                             Call StringToRs(rs, strOut)
 
+                            strOut = ""
+
                             If Not IsDBNull(drArray1(j)("IndBrClgGLAcForServBr")) Then
 
                                 strOut = "IndBrClgGLAcForServBr :" & GetNumStr(drArray1(j)("IndBrClgGLAcForServBr") & "", 0, 15) & GetSpace(5)
@@ -304,6 +320,8 @@ Partial Public Class ClsReportHO
                             End If
 
                             Call StringToRs(rs, strOut)
+
+                            strOut = ""
 
                             If Not IsDBNull(drArray1(j)("InstrAllowedInClgType1")) Then
 
@@ -343,6 +361,8 @@ Partial Public Class ClsReportHO
 
                             Call StringToRs(rs, strOut)
 
+                            strOut = ""
+
                             If Not IsDBNull(drArray1(j)("ClearingSuspenseGLAc")) Then
 
                                 strOut = "Clg Suspense GL A/c   :" & GetNumStr(drArray1(j)("ClearingSuspenseGLAc") & "", 0, 15)
@@ -367,6 +387,7 @@ Partial Public Class ClsReportHO
 
                             End If
 
+                            Call StringToRs(rs, strOut)
                             strOut = ""
                             Call StringToRs(rs, strOut)
                             lCount = 5
