@@ -46,10 +46,12 @@ Partial Public Class ClsReportHO
 
             With dt
                 mRowCounter = 0
-                StringToRs(DtReport, GetSpace(132).Replace(" ", "="))
-                mRecord = GetSpace(5) & "Code Name / Branch Name                       Address"
-                StringToRs(DtReport, mRecord)
-                StringToRs(DtReport, GetSpace(132).Replace(" ", "="))
+                If dt.Rows.Count > 0 Then
+                    StringToRs(DtReport, GetSpace(132).Replace(" ", "="))
+                    mRecord = GetSpace(5) & "Code Name / Branch Name                       Address"
+                    StringToRs(DtReport, mRecord)
+                    StringToRs(DtReport, GetSpace(132).Replace(" ", "="))
+                End If
 
                 For Each mRdr In dt.Rows
                     mAddress = ""
