@@ -33,11 +33,12 @@ ByVal userid As String, ByVal terminalid As Integer, ByVal dtpprepdate As Date, 
                     Exit Function
                 End If
             End If
-            blndata = True
+            blndata = False
             ' rptsel 1 selects template 9056. Any other value selects 9057, whose title reads
             ' "Report As On" instead of "As On".
             If rptsel = 1 Then
                 If ObjCallReports.GetReport(9056, EnumClass.RptFileTypeEnum.Report, True) Then
+                    blndata = True
 
 
                     ObjCallReports.m_Report.Database.Tables(0).SetDataSource(dt)
@@ -58,6 +59,7 @@ ByVal userid As String, ByVal terminalid As Integer, ByVal dtpprepdate As Date, 
                 End If
             Else
                 If ObjCallReports.GetReport(9057, EnumClass.RptFileTypeEnum.Report, True) Then
+                    blndata = True
 
                     ObjCallReports.m_Report.Database.Tables(0).SetDataSource(dt)
                     Try
@@ -73,8 +75,7 @@ ByVal userid As String, ByVal terminalid As Integer, ByVal dtpprepdate As Date, 
                     End Try
                 End If
             End If
-            blndata = True
-            GetLCTRRep = ObjCallReports.m_Report
+            If blndata Then GetLCTRRep = ObjCallReports.m_Report
         Catch ex As Exception
             ' Every failure is wrapped by LANVOVEXError with this method's name and the module
             ' name, then rethrown.
@@ -311,7 +312,7 @@ ByVal userid As String, ByVal terminalid As Integer, ByVal dtpprepdate As Date, 
                         If field.Name = strHeading Then
                             ' A formula's text must be a Crystal expression, so the heading is
                             ' wrapped in single quotes to make it a string literal.
-                            field.Text = "'" & strTmp & "'"
+                            field.Text = "'" & Replace(strTmp, "'", "''") & "'"
                         End If
                     Next
                 Next
