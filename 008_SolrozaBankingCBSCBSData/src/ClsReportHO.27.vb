@@ -251,6 +251,7 @@ Partial Public Class ClsReportHO
                 rsDscd = InitNewSchdTable()
                 For J = 0 To objData.Rows.Count - 1
                     objrs = rsDscd.NewRow
+                    mACCOUNT = CDbl(objData.Rows(J).Item("FromAcNo"))
                     objrs.Item("FromAcNo") = objData.Rows(J).Item("FromAcNo")
                     objrs.Item("FromAmt") = objData.Rows(J).Item("FromAmt")
                     objrs.Item("TrnDate") = objData.Rows(J).Item("TrnDate")
@@ -259,22 +260,22 @@ Partial Public Class ClsReportHO
                     objrs.Item("ToAcNo1") = objData.Rows(J).Item("ToAcNo")
                     objrs.Item("ToAmt1") = objData.Rows(J).Item("ToAmt")
                     J = J + 1
-                    If J <= objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
+                    If J > objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
                     If mACCOUNT = CDbl(objData.Rows(J).Item("FromAcNo")) Then
                         objrs.Item("ToAcNo2") = objData.Rows(J).Item("ToAcNo")
                         objrs.Item("ToAmt2") = objData.Rows(J).Item("ToAmt")
                         J = J + 1
-                        If J <= objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
+                        If J > objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
                         If mACCOUNT = CDbl(objData.Rows(J).Item("FromAcNo")) Then
                             objrs.Item("ToAcNo3") = objData.Rows(J).Item("ToAcNo")
                             objrs.Item("ToAmt3") = objData.Rows(J).Item("ToAmt")
                             J = J + 1
-                            If J <= objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
+                            If J > objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
                             If mACCOUNT = CDbl(objData.Rows(J).Item("FromAcNo")) Then
                                 objrs.Item("ToAcNo4") = objData.Rows(J).Item("ToAcNo")
                                 objrs.Item("ToAmt4") = objData.Rows(J).Item("ToAmt")
                                 J = J + 1
-                                If J <= objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
+                                If J > objData.Rows.Count - 1 Then rsDscd.Rows.Add(objrs) : Exit For
                                 rsDscd.Rows.Add(objrs)
                             Else
                                 rsDscd.Rows.Add(objrs)
@@ -282,8 +283,10 @@ Partial Public Class ClsReportHO
                         Else
                             rsDscd.Rows.Add(objrs)
                         End If
+                    Else
                         rsDscd.Rows.Add(objrs)
                     End If
+                    J = J - 1
                 Next
 
                 objRsMulti.m_Report.Database.Tables(0).SetDataSource(rsDscd)
