@@ -44,9 +44,8 @@ Partial Public Class ClsReportHO
                 End If
                 If mRpt.GetReport(10012, RptFileTypeEnum.PDF, True) Then
                     mRpt.m_Report.Database.Tables(0).SetDataSource(rs)
-                    ' blnData is set only after all three headers succeed. If any header object is
-                    ' missing, the caller's blnData value is left as it was, yet the report is
-                    ' still returned.
+                    ' blnData is set True once the data is bound, even if a header object is
+                    ' missing, and the report is returned.
                     Try
                         ' When OptDetail is off, group header, group footer and detail are all
                         ' hidden, so only the summary lines print.
@@ -65,10 +64,10 @@ Partial Public Class ClsReportHO
                         CType(mRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), TextObject).Text = gStrRepHeader
                         CType(mRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUserId"), TextObject).Text = UserId & "/" & TerminalId
 
-                        blnData = True
                     Catch ex As Exception
 
                     End Try
+                    blnData = True
                 Else
                     blnData = False
                     Return Nothing
@@ -232,8 +231,11 @@ Partial Public Class ClsReportHO
                 Catch ex As Exception
 
                 End Try
+                blnData = True
+            Else
+                blnData = False
+                Return Nothing
             End If
-            blnData = True
 
             Return mRpt.m_Report
         Catch ex As Exception
@@ -284,18 +286,20 @@ Partial Public Class ClsReportHO
 
             Select Case StrRateSelection
                 Case "Cr. Interest"
-                    Mint.fGetCrPatternHist()
+                    rs = Mint.fGetCrPatternHist()
                 Case "FLDSIQ Rate"
-                    Mint.fGetFLDSIQPatternHist()
+                    rs = Mint.fGetFLDSIQPatternHist()
                 Case "PLR Rate"
-                    Mint.fGetPLRPatternHist()
+                    rs = Mint.fGetPLRPatternHist()
             End Select
             If rs.Rows.Count <= 0 Then
                 blnData = False
                 Return Nothing
             Else
                 blnData = True
-                Return rs
+                Dim dtResult As DataTable = rs
+                rs = Nothing
+                Return dtResult
             End If
 
 
