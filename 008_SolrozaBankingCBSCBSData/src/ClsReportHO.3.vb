@@ -428,7 +428,7 @@ Partial Public Class ClsReportHO
     End Function
 
     ''' <summary>
-    ''' Builds the head office clearing bank list across inclusive branch and city code ranges. An
+    ''' Builds the head office clearing bank list across inclusive branch, city and bank code ranges. An
     ''' empty list still yields a report.
     ''' </summary>
     Public Function getClearingBanksHO(ByRef BlnData As Boolean, ByVal RptTitle As String, ByVal frmBank As Integer, ByVal toBank As Integer, ByVal frmCity As Integer, ByVal toCity As Integer, ByVal frmBranch As Integer, ByVal toBranch As Integer, ByVal userid As String, ByVal terminalid As Integer, ByVal mBranchCode As String, ByVal workingdate As DateTime) As CrystalDecisions.CrystalReports.Engine.ReportDocument
@@ -439,9 +439,9 @@ Partial Public Class ClsReportHO
         Try
             'Get Report Object for HO Clearing Banks Report
             If repClass.GetReport(ReportId.HO_Clearing_Banks, EnumClass.RptFileTypeEnum.RPT, True) = True Then
-                ' Both ranges are inclusive, and the query filters only on branch and city.
+                ' All ranges are inclusive, and the query filters on branch, city and bank.
                 strQuery = "  select c.name as city ,clg.* from ClearingBanks clg, Cities c " & _
-                           " where clg.citycode = c.code and clg.branchcode between " & frmBranch & " and " & toBranch & " and clg.citycode between " & frmCity & " and " & toCity
+                           " where clg.citycode = c.code and clg.branchcode between " & frmBranch & " and " & toBranch & " and clg.citycode between " & frmCity & " and " & toCity & " and clg.code between " & frmBank & " and " & toBank
                 AddToLog("getClearingBanksHO", strQuery)
                 dtCustomerDocument = OpenDataTable(strQuery, "", True)
                 repClass.m_Report.Database.Tables(0).SetDataSource(dtCustomerDocument)
