@@ -18,8 +18,8 @@ Partial Public Class ClsReportHO
         Try
 
             ' ExistingAcNo lists the customer's accounts as "acno-name" joined by commas, leaving
-            ' out any account whose number appears in an AcNoList of that customer's change
-            ' history. STUFF removes the leading comma, so two accounts give e.g.
+            ' out any account whose number heads an "acno-name" entry of an AcNoList of that
+            ' customer's change history. STUFF removes the leading comma, so two accounts give e.g.
             ' "101-Ravi,102-Ravi".
             sSQL = "select cu.branchcode,c.CustNo ExistingCustno,c.MappedCustNo,cu.name,u.AlphaCode as OprAlpha," & _
          "c.AcNoList MappedAcNo,c.CorrDate,c.CorrTime, " & _
@@ -27,7 +27,7 @@ Partial Public Class ClsReportHO
          " where a.customernumber=cu.code and a.acno not in " & _
          " (Select a1.acno from Accounts a1, custnochangehistory c1  " & _
          " where a1.CustomerNumber=c1.custno and a1.customernumber=a.customernumber " & _
-         " and charindex(cast(a1.acno as varchar),c1.acnolist)>0 ) for xml " & _
+         " and charindex(',' + cast(a1.acno as varchar) + '-', ',' + c1.acnolist)>0 ) for xml " & _
          " path('')),1,1,'') ) ExistingAcNo " & _
          " from CustNoChangeHistory c left outer join users u on c.opr=u.code, customer cu " & _
          " where c.CustNo=cu.Code " & _
