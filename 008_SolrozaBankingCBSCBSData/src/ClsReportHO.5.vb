@@ -276,10 +276,10 @@ Partial Public Class ClsReportHO
 
                     ElseIf sel = 2 Then
                         If DBType = EnumClass.DataBaseTypeEnum.SqlServer Then
-                            ' Style 101 turns ModificationDate into mm/dd/yyyy text with no
-                            ' time part, so on SQL Server this Between compares text, while
-                            ' the Oracle line below compares the column itself.
-                            ssql = ssql & " and convert(nvarchar(12),U.ModificationDate,101) Between '" & GetDateStringForSQL(frmdate, False) & "' and '" & GetDateStringForSQL(todate, False) & "'"
+                            ' Style 101 drops the time part of ModificationDate and the text
+                            ' is turned back into a datetime, so on SQL Server this Between
+                            ' compares dates, while the Oracle line below compares the column itself.
+                            ssql = ssql & " and convert(datetime,convert(nvarchar(12),U.ModificationDate,101),101) Between '" & GetDateStringForSQL(frmdate, False) & "' and '" & GetDateStringForSQL(todate, False) & "'"
                         ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                             ssql = ssql & " and U.ModificationDate Between '" & GetDateStringForSQL(frmdate, False) & "' and '" & GetDateStringForSQL(todate, False) & "'"
                         End If
@@ -310,10 +310,10 @@ Partial Public Class ClsReportHO
                     & " u.IdentityNumber,(convert(varchar(50),u.passinglevel) + '-' + convert(varchar(50),pl.name)) as passinglevel," _
                                & " u.ModificationDate as CreationDate, u.indicator, u.disabled, U1.AlphaCode As CreatedBy, U2.Alphacode As AuthoriseBy " _
                                & " , '' As NewValue " _
-                                & " ,Case indicator when 9 then 'Deleted' " _
+                                & " ,Case u.indicator when 9 then 'Deleted' " _
                                 & " when 0 then 'Active' else 'Unknown' end IndicatorDescr," _
-                                & "Case Multiplelogin when 1 then 'YES' ELSE 'NO' END MULTIPLELOGIN," _
-                                & "case disabled when 1 then 'disabled' else 'Enabled' end StatusDescr " _
+                                & "Case u.Multiplelogin when 1 then 'YES' ELSE 'NO' END MULTIPLELOGIN," _
+                                & "case u.disabled when 1 then 'disabled' else 'Enabled' end StatusDescr " _
                                 & " from (" & dbHelper.GetSelectQuery("users") & " where code between " & frmuserid & " and " & touserid & "" _
                                 & " and modificationdate between '" & GetDateStringForSQL(frmdate, False) & "' and '" & GetDateStringForSQL(todate, False) & "'" _
                                 & ") u, passwordhistory p,  " _
@@ -373,8 +373,8 @@ Partial Public Class ClsReportHO
             ' disposes dtrep.
             If dtrep.Rows.Count <= 0 Then blndata = False : Return Nothing
 
-            ' If the report template cannot be loaded, the method still sets blndata True and
-            ' returns m_Report as it stands.
+            ' If the report template cannot be loaded, blndata is False and Nothing is
+            ' returned.
             If objrep.GetReport(9061, EnumClass.RptFileTypeEnum.CrystalReport, True) Then
                 ' The query's column names and aliases must match the fields of the report's
                 ' first table.
@@ -413,6 +413,8 @@ Partial Public Class ClsReportHO
                 Catch ex As Exception
                 End Try
 
+            Else
+                blndata = False : Return Nothing
             End If
 
             blndata = True
