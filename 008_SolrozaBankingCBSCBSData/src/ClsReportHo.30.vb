@@ -42,7 +42,7 @@ Partial Public Class ClsReportHO
                 ' With pHo = 1 the rights are driven from the users in the id range, so only
                 ' levels that have at least one user in that range appear. Users with Indicator 9
                 ' are left out.
-                strQuery = " Select leveldesc.Code As PassingLevel, leveldesc.Descr As PassingLevelDescr, M.Code As MainMenuCode, M.ParentCode, M.FunctionName, " & _
+                strQuery = " Select distinct leveldesc.Code As PassingLevel, leveldesc.Descr As PassingLevelDescr, M.Code As MainMenuCode, M.ParentCode, M.FunctionName, " & _
                         "SubMenuTbl.Code as SubMenu1, " & _
                         " SubMenuTbl.ParentCode as SubParentCode1, SubMenuTbl.FunctionName as SubFunctionName1, " & _
                         " SubMenuTbl2.Code as SubMenu2, SubMenuTbl2.ParentCode as SubParentCode2, " & _
@@ -134,8 +134,10 @@ Partial Public Class ClsReportHO
                     CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID/ Terminal Id :" & userid & "/" & terminalid
                 Catch ex As Exception
                 End Try
+                blndata = True
+            Else
+                blndata = False
             End If
-            blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
             ' Errors are rethrown wrapped with the procedure and module names.
@@ -220,8 +222,10 @@ Partial Public Class ClsReportHO
                 Catch ex As Exception
                 End Try
 
+                blndata = True
+            Else
+                blndata = False
             End If
-            blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, PROC_NAME, g_modName)
@@ -300,10 +304,10 @@ Partial Public Class ClsReportHO
 
                     End Try
                 End With
+                blndata = True
             Else
                 blndata = False
             End If
-            blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, PROC_NAME, g_modName)
