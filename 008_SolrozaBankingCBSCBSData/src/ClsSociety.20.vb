@@ -35,6 +35,7 @@ Partial Public Class clsSociety
 
             CType(clsRP.m_Report.ReportDefinition.ReportObjects.Item("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
             CType(clsRP.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID  : " + mUserId + " / " & mTerminalId
+            clsRP.m_Report.Database.Tables(0).SetDataSource(dt)
             GetDCBPurposeWiseReport = clsRP.m_Report
             blnData = True
         Catch ex As Exception
