@@ -45,12 +45,15 @@ Public Class dCashWithdrawalRequest
         Dim Strsql As String = ""
         Dim rs As New DataTable
         Try
-            ' Only SQL Server and Oracle have a statement here. Both return max Auto plus 1, or 1
+            ' SQL Server and Oracle use their own null functions; other types use coalesce. All
+            ' return max Auto plus 1, or 1
             ' on an empty table.
             If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                 Strsql = " select isnull(max(Auto),0)+1 as Auto from CashWithdrawalRequest"
             ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 Strsql = " select nvl(max(Auto),0)+1 as Auto from CashWithdrawalRequest"
+            Else
+                Strsql = " select coalesce(max(Auto),0)+1 as Auto from CashWithdrawalRequest"
             End If
             rs = OpenDataTable(Strsql, tablename, True)
             Return CInt(rs.Rows(0).Item("Auto"))
