@@ -70,7 +70,6 @@ Partial Public Class DataCommon
                    & " with ENCRYPTION " & vbCrLf _
                    & " AS " & vbCrLf _
                    & " Declare @strSql varchar(4000) " & vbCrLf _
-                   & " Declare @strSql1 varchar(4000) " & vbCrLf _
                    & " Declare @strTemp varchar(4000)  " & vbCrLf _
                    & " Declare	@mCond	varchar(100) " & vbCrLf _
                    & " Declare @strCurrCond	varchar(100) " & vbCrLf _
@@ -129,9 +128,9 @@ Partial Public Class DataCommon
                    & "				set @strCurrCond = ' and UPPER(M.Currencycode) = ''' + UPPER(REPLACE(@Curr, '''', '''''')) + ''' ' " & vbCrLf _
                    & "             set @strCurrTemCond = ' and UPPER(Currencycode) = ''' + UPPER(REPLACE(@Curr, '''', '''''')) + ''' '  " & vbCrLf _
                    & "			End " & vbCrLf _
-                   & "		ELse " & vbCrLf _
+                   & "		ELse Begin " & vbCrLf _
                    & "			set @strCurrCond = '  ' " & vbCrLf _
-                   & "         set @strCurrTemCond = '	' " & vbCrLf _
+                   & "         set @strCurrTemCond = '	' End " & vbCrLf _
                    & "       set @strTemp = 'Insert Into #MontlyTrn@Terminal(acno,trndate,CRDR,Particulars,Amount,Status,Authorised,Vouchertakenfrom,type,Currencycode,TransactionCode,BranchCode)     " & vbCrLf _
                    & "          (select acno,trndate,CRDR,Particulars,Amount,Status,Authorised,Vouchertakenfrom,type,Currencycode,TransactionCode,BranchCode " & vbCrLf _
                    & "          from ' + @sTableName + ' where Amount between  ' + CAST(@STAmt AS VARCHAR(19)) + '  and  ' + CAST(@EndAmt AS VARCHAR(19)) + '  " & vbCrLf _
@@ -234,12 +233,12 @@ Partial Public Class DataCommon
                    & "							set @strSql = ' Insert Into #TmpLCTR@Terminal(rep,Acno,trnDate,CrDR,Particulars,Deposit)    (  Select 4 as rep, m.acno ,m.trndate ,m.CRDR,m.Particulars, Sum(m.Amount) as Deposit     from  #MontlyTrn@Terminal  m    where  " & vbCrLf _
                    & "							m.acno between  ' + CAST(@FAcNo AS VARCHAR(13)) + '  and  ' + CAST(@TAcNo AS VARCHAR(13)) + '    and M.Status = 0  and M.Authorised = 1   AND M.Amount between  ' + CAST(@STAmt AS VARCHAR(19)) + '  and  ' + CAST(@EndAmt AS VARCHAR(19)) + '    And M.Vouchertakenfrom <> 401  " & vbCrLf _
                    & "							and ( m.crdr = 4 or (m.crdr = 6 and m.VoucherTakenFrom  = 13 and m.transactioncode<>m.branchcode))  and m.Trndate between ''' + @StrFTrnDate + ''' and  ''' + @StrTTrnDate + '''  " & vbCrLf _
-                   & "							Group By  m.acno ,m.TrnDate ,m.CRDR ,m.Particulars  " & vbCrLf _
+                   & "							' + @strCurrCond + ' Group By  m.acno ,m.TrnDate ,m.CRDR ,m.Particulars  " & vbCrLf _
                    & "							union all  " & vbCrLf _
                    & "							Select 4 as rep, m.acno ,m.trndate ,m.CRDR,m.Particulars, Sum(m.Amount) as Deposit  from DailyTransactions m  where  " & vbCrLf _
                    & "							m.acno between  ' + CAST(@FAcNo AS VARCHAR(13)) + '  and  ' + CAST(@TAcNo AS VARCHAR(13)) + '    and M.Status = 0  and M.Authorised = 1   AND M.Amount between  ' + CAST(@STAmt AS VARCHAR(19)) + '  and  ' + CAST(@EndAmt AS VARCHAR(19)) + '    And M.Vouchertakenfrom <> 401  " & vbCrLf _
                    & "							and ( m.crdr = 4 or (m.crdr = 6 and m.VoucherTakenFrom  = 13 and m.transactioncode<>m.branchcode))  and m.Trndate between ''' + @StrFTrnDate + ''' and  ''' + @StrTTrnDate + '''  " & vbCrLf _
-                   & "							Group By m.acno ,m.TrnDate ,m.CRDR ,m.Particulars )' 										End  " & vbCrLf _
+                   & "							' + @strCurrCond + ' Group By m.acno ,m.TrnDate ,m.CRDR ,m.Particulars )' 										End  " & vbCrLf _
                    & "						Else if @TrnType = 2  " & vbCrLf _
                    & "							Begin " & vbCrLf _
                    & "							set @strSql = '  Insert Into #TmpLCTR@Terminal(rep,Acno,trnDate,CrDR,Particulars,Deposit)    ( Select 5 as rep, m.acno ,m.trndate ,m.CRDR,m.Particulars, Sum(m.Amount) as Deposit    from  #MontlyTrn@Terminal  m  where  " & vbCrLf _
@@ -397,7 +396,7 @@ Partial Public Class DataCommon
             lSQL = lSQL _
                    & "  End  " & vbCrLf _
                    & "			End " & vbCrLf _
-                   & "			exec(@strSql + @strSql1)  " & vbCrLf
+                   & "			exec(@strSql)  " & vbCrLf
             ' The customer type description comes from a scalar subquery. Customertypecontrol must
             ' therefore hold at most one row for each basetype and customertype pair; a second row
             ' makes the whole statement fail.
