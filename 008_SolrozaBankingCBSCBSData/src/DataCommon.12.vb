@@ -192,9 +192,9 @@ Partial Public Class DataCommon
             sb.AppendLine(" End ")
             sb.AppendLine(" If @BookingCreditNormal = 2 ")
             sb.AppendLine(" BEGIN ")
-            ' CAST to VARCHAR without a length yields at most 30 characters, so longer
-            ' clearing-type lists are cut here.
-            sb.AppendLine(" SET @mCond = @mCond + ' and IsNull(t.status,0)=2 and t.ClgType in ' + CAST(@MCLgTYPE AS VARCHAR) + '  '")
+            ' The raw clearing-type list is appended whole. With no list, only the status
+            ' filter applies.
+            sb.AppendLine(" SET @mCond = @mCond + ' and IsNull(t.status,0)=2 ' + IsNull(' and t.ClgType in ' + @mClgType, '') + '  '")
             sb.AppendLine(" End ")
             ' A branch code of 9999 means all branches.
             sb.AppendLine(" If @mBranchCode <> 9999  ")
@@ -236,11 +236,11 @@ Partial Public Class DataCommon
             sb.AppendLine(" SET @strsql = Replace(@strsql, 't.type<26', 't.type<27') ")
             sb.AppendLine(" If @pDayEB = 1  ")
             sb.AppendLine(" BEGIN ")
-            sb.AppendLine(" SET @strsql = @strsql + ' and t.VoucherTakenFrom = 195 ' ")
+            sb.AppendLine(" SET @strsql = Replace(@strsql, 'order by', ' and t.VoucherTakenFrom = 195 order by') ")
             sb.AppendLine(" End ")
             sb.AppendLine(" If @pDayEB = 2  ")
             sb.AppendLine(" BEGIN ")
-            sb.AppendLine(" SET @strsql = @strsql + ' and t.VoucherTakenFrom in (191,192 ) ' ")
+            sb.AppendLine(" SET @strsql = Replace(@strsql, 'order by', ' and t.VoucherTakenFrom in (191,192 ) order by') ")
             sb.AppendLine(" End ")
             sb.AppendLine(" End ")
             ' Only the two currency codes are bound as parameters, since @mCuCond refers to
@@ -252,6 +252,7 @@ Partial Public Class DataCommon
             sb.AppendLine(" SET @strSub = Replace(@strSub, 'c.*,b.name as BankName,cb.name as BranchName ,a.name as AcName', 'at.Code,at.AlphaCode , Count(c.Auto) as NoofVoucher, Sum(c.Amount) as Amount') ")
             sb.AppendLine(" SET @strSub = Replace(@strSub, 'Accounts a', 'Accounts a ,AccountType at ') ")
             sb.AppendLine(" SET @strSub = Replace(@strSub, 'order by t.acno,t.CurrencyCode,t.actype', ' and at.code = a.actype Group by At.Code,At.AlphaCode') ")
+            sb.AppendLine(" SET @strSub = Replace(@strSub, 'order by t.auto,t.CurrencyCode,t.actype,t.entrynode', ' and at.code = a.actype Group by At.Code,At.AlphaCode') ")
             sb.AppendLine(" EXEC sp_executesql @strSub, N'@pFromCurrency VARCHAR(3), @pToCurrency VARCHAR(3)', @pFromCurrency, @pToCurrency ")
             sb.AppendLine(" End ")
             sb.AppendLine(" SET NOCOUNT OFF;  ")
