@@ -264,6 +264,7 @@ Partial Public Class DataCommon
             strQry.AppendLine("			IF @TrnType = 2   ")
             strQry.AppendLine("			BEGIN   ")
             strQry.AppendLine("				SET @sTemp = @sTemp + ' and isnull(a.SystemGenerated,0)=1 '   ")
+            strQry.AppendLine("				SET @sTemp = Replace(@sTemp, 'a.type<26', 'a.type<27')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("			   ")
             ' 9999 or more means all terminals. A smaller value keeps only rows entered from that
@@ -592,11 +593,11 @@ Partial Public Class DataCommon
             strQry.AppendLine("			SET @strsql = Replace(@strsql, 'a.type<26', 'a.type<27')   ")
             strQry.AppendLine("			IF @pDayEB = 1   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @strsql = @strsql + ' and a.VoucherTakenFrom = 195 '   ")
+            strQry.AppendLine("				SET @strsql = Replace(@strsql, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom = 195 ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("			ELSE IF @pDayEB = 2   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @strsql = @strsql + ' and a.VoucherTakenFrom IN (191,192) '   ")
+            strQry.AppendLine("				SET @strsql = Replace(@strsql, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom IN (191,192) ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("			   ")
@@ -691,8 +692,9 @@ Partial Public Class DataCommon
             strQry.AppendLine("				BEGIN   ")
             ' With comma joins before it, this LEFT JOIN binds only to g, so its ON clause can see
             ' g and c but not a or p. The c alias exists so the Replace and clgType steps below
-            ' can test c.status and c.clgType.
-            strQry.AppendLine("					SET @tmpStr = @tmpStr + ' dailytransactions a,accounttype p, TrnClgDetails g left outer join ClearingTransactions c on g.acno = c.acno '   ")
+            ' can test c.status and c.clgType. A clearing row points at its daily entry, and so at
+            ' that entry's clearing detail, through ValueAuto and ValueDate.
+            strQry.AppendLine("					SET @tmpStr = @tmpStr + ' dailytransactions a,accounttype p, TrnClgDetails g left outer join ClearingTransactions c on g.auto = c.valueauto and g.trndate = c.valuedate and g.branchcode = c.branchcode '   ")
             strQry.AppendLine("				END   ")
             strQry.AppendLine("				ELSE   ")
             strQry.AppendLine("				BEGIN   ")
@@ -768,11 +770,11 @@ Partial Public Class DataCommon
             strQry.AppendLine("			SET @tmpStr = Replace(@tmpStr, 'a.type<26', 'a.type<27')   ")
             strQry.AppendLine("			IF @pDayEB = 1   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom = 195 '   ")
+            strQry.AppendLine("				SET @tmpStr = Replace(@tmpStr, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom = 195 ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("			ELSE IF @pDayEB = 2    ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom in (191,192 ) '   ")
+            strQry.AppendLine("				SET @tmpStr = Replace(@tmpStr, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("		   ")
@@ -840,7 +842,7 @@ Partial Public Class DataCommon
             strQry.AppendLine("				BEGIN   ")
             ' As in the second result set, c exists so the clgType and status tests below can look
             ' at the clearing row.
-            strQry.AppendLine("					SET @tmpStr = @tmpStr + ' dailytransactions a,transactiontype t, TrnClgDetails g  left outer join ClearingTransactions c on g.acno = c.acno '   ")
+            strQry.AppendLine("					SET @tmpStr = @tmpStr + ' dailytransactions a,transactiontype t, TrnClgDetails g  left outer join ClearingTransactions c on g.auto = c.valueauto and g.trndate = c.valuedate and g.branchcode = c.branchcode '   ")
             strQry.AppendLine("				END   ")
             strQry.AppendLine("				ELSE   ")
             strQry.AppendLine("				BEGIN   ")
@@ -929,11 +931,11 @@ Partial Public Class DataCommon
             strQry.AppendLine("			SET @tmpStr = Replace(@tmpStr, 'a.type<26', 'a.type<27')   ")
             strQry.AppendLine("			IF @pDayEB = 1   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom = 195 '   ")
+            strQry.AppendLine("				SET @tmpStr = Replace(@tmpStr, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom = 195 ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("			ELSE IF @pDayEB = 2   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom in (191,192 ) '   ")
+            strQry.AppendLine("				SET @tmpStr = Replace(@tmpStr, ' and a.authorised = 1 ', ' and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ')   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("		   ")
