@@ -290,7 +290,7 @@ Partial Public Class DataCommon
             ' TOP 1 picks one clearing bank for the branch's city and formats it as name and code.
             ' For example, 'ABC ' with code 12 gives 'ABC (12)'.
             str.AppendLine("			SET @strsql = @strsql + ' (select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode) as cbname,a.clgbranch,  ")
-            str.AppendLine("			(select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.bankcode) as cbrname,  ")
+            str.AppendLine("			(select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.branchcode) as cbrname,  ")
             str.AppendLine("			a.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.currencyAmount as amount,a.entrynode,  ")
             str.AppendLine("			(select alphacode from users where code = a.operator) as opr, (select alphacode from users where code = a.supervisor) as spr,a.CurrencyCode   ")
             str.AppendLine("			from clearingtransactions a,accounts s,accounttype p,transactiontype t  '  ")
@@ -344,7 +344,7 @@ Partial Public Class DataCommon
             str.AppendLine("				SET @strsql = @strsql + ' ' + CAST(@DeptStatus AS VARCHAR) + ' as DepartmentStatus,' + CAST(@DeptSelection AS VARCHAR) + ' as DepartmentSelection,0 as DeptCode,'' '' as DeptName, '  ")
             str.AppendLine("			END  ")
             str.AppendLine("			SET @strsql = @strsql + ' (select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = g.bankcode and y.code=a.branchcode) as cbname,g.branch as clgbranch,  ")
-            str.AppendLine("			(select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =g.bankcode) as cbrname,   ")
+            str.AppendLine("			(select top 1 ltrim(rtrim(z.name)) + '' ('' + cast(z.code as varchar) + '')'' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =a.branchcode) as cbrname,   ")
             str.AppendLine("			g.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.amount,a.entrynode,  ")
             str.AppendLine("			(select alphacode from users where code = a.operator) as opr,   ")
             str.AppendLine("			(select alphacode from users where code = a.supervisor) as spr,a.currencyCode'  ")
@@ -599,7 +599,7 @@ Partial Public Class DataCommon
             str.AppendLine("				SET @vSumQry = @vSumQry + ',accounts s,accounttype p,transactiontype t, trnclgdetails g   ")
             ' Account types with codes above 2 match on code alone. Codes 1 and 2 must also match
             ' on currency code.
-            str.AppendLine("				Where a.Acno = s.Acno And  ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and a.currencycode=p.currencycode))and a.AcType = p.Code And t.Code = a.Type   ")
+            str.AppendLine("				Where a.Acno = s.Acno and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' And  ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and a.currencycode=p.currencycode))and a.AcType = p.Code And t.Code = a.Type   ")
             ' The normal summary reads clearing bank details through trnclgdetails, joined on
             ' auto, trndate and branchcode.
             str.AppendLine("				and a.auto = g.auto and a.trndate = g.trndate and a.branchcode = g.branchcode ' + @vWhere + @vMainCond  ")
@@ -641,6 +641,17 @@ Partial Public Class DataCommon
             str.AppendLine("				IF @pDayEB = 2  ")
             str.AppendLine("				BEGIN  ")
             str.AppendLine("					SET @vSumQry = @vSumQry + ' and a.VoucherTakenFrom in (191,192 ) '  ")
+            str.AppendLine("				END  ")
+            str.AppendLine("			END  ")
+            str.AppendLine("			IF @mClgTypeCond <> ''   ")
+            str.AppendLine("			BEGIN  ")
+            str.AppendLine("				IF @BookingCreditNormal = 2 --Normal   ")
+            str.AppendLine("				BEGIN  ")
+            str.AppendLine("					SET @vSumQry = @vSumQry + ' and g.type in ' + @CLgTYPE  ")
+            str.AppendLine("				END  ")
+            str.AppendLine("				ELSE  ")
+            str.AppendLine("				BEGIN  ")
+            str.AppendLine("					SET @vSumQry = @vSumQry + ' and a.clgtype in ' + @CLgTYPE  ")
             str.AppendLine("				END  ")
             str.AppendLine("			END  ")
             str.AppendLine("		  ")
