@@ -453,7 +453,7 @@ Partial Public Class DataCommon
             ' A main group is the quotient (acno - 9999002000000) / 1000, so account 9999002012345
             ' has offset 12345 and main group 12. Quotients up to 50 feed this expense pass. The
             ' income pass below takes those above 50.
-            sb.AppendLine("         select distinct floor((acno-9999002000000)/1000) from #PL where actype=2 and ((acno-9999002000000)/1000 )<=50 ")
+            sb.AppendLine("         select distinct floor((acno-9999002000000)/1000) from #PL where actype=2 and floor((acno-9999002000000)/1000 )<=50 ")
             sb.AppendLine("     OPEN rs1 ")
 
             sb.AppendLine("     FETCH NEXT FROM rs1 into @MainAcNo     ")
@@ -900,7 +900,7 @@ Partial Public Class DataCommon
             ' The income pass walks the data the same way as the expense pass, but over quotients
             ' above 50. It writes into #PLIncome with Flag 'Income', and balances are not negated.
             ' Its SRNOs continue from the counter the expense side left.
-            sb.AppendLine("         select distinct floor((acno-9999002000000)/1000) from #PL where actype=2 and ((acno-9999002000000)/1000 )>50 ")
+            sb.AppendLine("         select distinct floor((acno-9999002000000)/1000) from #PL where actype=2 and floor((acno-9999002000000)/1000 )>50 ")
             sb.AppendLine("     OPEN rs1 ")
 
             sb.AppendLine("     FETCH NEXT FROM rs1 into @MainAcNo     ")
