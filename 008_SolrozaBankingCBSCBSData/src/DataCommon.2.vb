@@ -392,7 +392,7 @@ Partial Public Class DataCommon
                 oCmd = New SqlClient.SqlCommand
                 Dim oParm As SqlClient.SqlParameter
 
-                For intCnt As Integer = 0 To UBound(params) - 1
+                For intCnt As Integer = 0 To UBound(params)
                     ' Rows of the two-dimensional array hold the name in column 0, the size in
                     ' column 2 and the value in column 3.
                     oParm = New SqlClient.SqlParameter(params(intCnt, 0).ToString, params(intCnt, 3))
@@ -407,7 +407,7 @@ Partial Public Class DataCommon
 
                 Dim oParm As OleDb.OleDbParameter
 
-                For intCnt As Integer = 0 To UBound(params) - 1
+                For intCnt As Integer = 0 To UBound(params)
                     oParm = New OleDb.OleDbParameter(params(intCnt, 0).ToString, params(intCnt, 3))
                     oParm.Size = params(intCnt, 2)
                     oCmd.Parameters.Add(oParm)
@@ -431,6 +431,7 @@ Partial Public Class DataCommon
             oCmd.Connection = Me.Conn
 
             oAdp = GetDataAdapter(oCmd)
+            oAdp.Fill(oRS)
             RunStoredProcessDt = True
         Catch ex As Exception
             Throw basGen.LANVOVEXError(ex, "RunSPReturnRS", NameOf(DataCommon), True)
