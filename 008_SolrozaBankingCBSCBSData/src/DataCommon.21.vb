@@ -109,7 +109,7 @@ Partial Public Class DataCommon
             strsb.AppendLine("            SET @strEnDate=convert(varchar(10),@EnDate,101)     ")
             strsb.AppendLine("         END ")
             strsb.AppendLine("          ")
-            strsb.AppendLine("         IF ISDATE(@EnDate)=1 ")
+            strsb.AppendLine("         IF ISDATE(@WorkingDate)=1 ")
             strsb.AppendLine("         BEGIN ")
             strsb.AppendLine("            SET @strWorkingDate=convert(varchar(10),@WorkingDate,101)             ")
             strsb.AppendLine("         END ")
@@ -164,7 +164,7 @@ Partial Public Class DataCommon
             ' list codes each wrapped in single quotes, for example 'USD','EUR'. The quotes keep a
             ' short code from matching inside a longer one. An empty @CurrencyCode gives report 1
             ' no rows.
-            strsb.AppendLine("            and ab.acno=a.acno and a.acno = na.acno and na.npacode=npa.code and a.branchcode=1001 and CHARINDEX('''''''' + RTRIM(a.CurrencyCode) + '''''''', @CurrencyCode) > 0  ")
+            strsb.AppendLine("            and ab.acno=a.acno and a.acno = na.acno and na.npacode=npa.code and a.branchcode= ' + CAST(@mBranchCode AS VARCHAR) + ' and CHARINDEX('''''''' + RTRIM(a.CurrencyCode) + '''''''', @CurrencyCode) > 0  ")
             strsb.AppendLine("            and IsNull(na.Status,0) <> 9  and (na.isreversed=0 or na.isreversed is null) order by a.Acno '  ")
             strsb.AppendLine("             ")
             strsb.AppendLine("            SET @strSQL1 = 'SELECT * FROM iNPAReason' ")
@@ -242,6 +242,7 @@ Partial Public Class DataCommon
             strsb.AppendLine("            BEGIN ")
             strsb.AppendLine("                SET @ActyeQ = ' a.actype between ' + CAST(@Actype AS VARCHAR) + ' and ' + CAST(@pTActype AS VARCHAR) ")
             strsb.AppendLine("            END ")
+            strsb.AppendLine("            SET @mCuCond = ' and ' + @ActyeQ ")
             strsb.AppendLine("             ")
             ' When @stDate equals @WorkingDate, report 5 computes from live data and can save a
             ' snapshot to npahistory. Any other start date reads stored snapshots between @stDate
@@ -386,7 +387,7 @@ Partial Public Class DataCommon
             strsb.AppendLine("            From Accounts a , AccountMaster am, LimitAccount LA , iNPAAcMaster na  , BranchMaster br ,AccountType at ,interestmaster im  ")
             strsb.AppendLine("            where a.acno = am.acno and a.acno = la.acno  and A.acno = na.acno and a.acno = im.acno  and am.acno = la.acno and am.acno = na.acno  and  ")
             strsb.AppendLine("            am.acno = im.acno and la.acno = na.acno and la.acno = im.acno and na.acno = im.acno And br.Code = a.BranchCode And a.Actype = at.Code And UPPER(a.CurrencyCode)=UPPER(at.CurrencyCode)  ")
-            strsb.AppendLine("            and a.BranchCode = 1001 and ISNULL(na.status,0) <>9 and a.acno  between ' + CAST(@stAcno AS VARCHAR) + ' and ' + CAST(@EndAcno AS VARCHAR) + ' order by im.intApplyDate ,a.name '             ")
+            strsb.AppendLine("            and a.BranchCode = ' + CAST(@mBranchCode AS VARCHAR) + ' and ISNULL(na.status,0) <>9 and a.acno  between ' + CAST(@stAcno AS VARCHAR) + ' and ' + CAST(@EndAcno AS VARCHAR) + ' order by im.intApplyDate ,a.name '             ")
             strsb.AppendLine("         END-- IF @intRep = 8 ")
             strsb.AppendLine("         IF @intRep = 9 ")
             strsb.AppendLine("         BEGIN ")
@@ -435,6 +436,7 @@ Partial Public Class DataCommon
             strsb.AppendLine("                SET @ActyeQ = ' a.actype between ' + CAST(@Actype AS VARCHAR) + ' and ' + CAST(@pTActype AS VARCHAR) ")
             strsb.AppendLine("            END ")
             strsb.AppendLine("             ")
+            strsb.AppendLine("            SET @mCuCond = ' and ' + @ActyeQ ")
             strsb.AppendLine("            IF @stDate = @WorkingDate  ")
             strsb.AppendLine("            BEGIN ")
             strsb.AppendLine("                SET @strSQL = 'select a.acno,a.name, (am.clearbalance * isnull(c.notrate,0))/' + CAST(@sglNotRate AS VARCHAR) + ' as clearbalance,  ")
