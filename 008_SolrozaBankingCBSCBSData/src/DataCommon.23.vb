@@ -140,12 +140,11 @@ Partial Public Class DataCommon
                     sql.AppendLine(" v_err_code NUMBER; ")
                     sql.AppendLine(" v_err_msg VARCHAR2(200); ")
                     sql.AppendLine(" BEGIN ")
-                    sql.AppendLine(" delete from intapplieddetails where acno=Acno and intapplydate=pIntApplyDate; ")
+                    sql.AppendLine(" delete from intapplieddetails where acno=VSTL_UpdateDetailforSBInt.Acno and intapplydate=pIntApplyDate; ")
                     sql.AppendLine(" begin ")
                     sql.AppendLine(" Insert into intapplieddetails(acno,branchcode,intfromdate,inttodate,intapplydate,crinterest,drinterest,penalinterest,fldsiqinterest,accuminterest,ind7interest,crinterestind,drinterestind,penalinterestind,agclginterest,taxoncrint,taxondrint) ")
-                    sql.AppendLine(" values(Acno,pBrCode,pIntApplyDate,pToDate,pIntApplyDate,pCrIntAmt,pDrIntAmt,pPenalIntAmt,pFLDSIQInt,pIntAccumAmt,pIntInd7,pCrIntInd,pDrIntInd,pPnlIntInd,pAgClgAmt,pTaxOnCrInt,pTaxOnDrInt); ")
+                    sql.AppendLine(" values(Acno,pBrCode,pIntFromDate,pToDate,pIntApplyDate,pCrIntAmt,pDrIntAmt,pPenalIntAmt,pFLDSIQInt,pIntAccumAmt,pIntInd7,pCrIntInd,pDrIntInd,pPnlIntInd,pAgClgAmt,pTaxOnCrInt,pTaxOnDrInt); ")
                     sql.AppendLine(" End; ")
-                    sql.AppendLine(" End ; ")
                     sql.AppendLine(" EXCEPTION ")
                     sql.AppendLine(" WHEN OTHERS ")
                     sql.AppendLine(" THEN ")
@@ -154,7 +153,6 @@ Partial Public Class DataCommon
                     ' Oracle accepts user error numbers only from -20000 to -20999. The message is
                     ' cut to 200 characters to fit v_err_msg.
                     sql.AppendLine(" RAISE_APPLICATION_ERROR (-20000, v_err_msg); ")
-                    sql.AppendLine(" END; ")
                     sql.AppendLine(" END; ")
                 Case EnumClass.DataBaseTypeEnum.SQLSERVER
                     sql.AppendLine("CREATE PROCEDURE [dbo].[VSTL_UpdateDetailforSBInt]  ")
@@ -195,7 +193,7 @@ Partial Public Class DataCommon
                     sql.AppendLine(" delete from intapplieddetails where acno=@Acno and intapplydate=@pIntApplyDate  ")
                     sql.AppendLine(" begin ")
                     sql.AppendLine(" Insert into intapplieddetails(acno,branchcode,intfromdate,inttodate,intapplydate,crinterest,drinterest,penalinterest,fldsiqinterest,accuminterest,ind7interest,crinterestind,drinterestind,penalinterestind,agclginterest,taxoncrint,taxondrint)  ")
-                    sql.AppendLine(" values(@Acno,@pBrCode,@pIntApplyDate,@pToDate,@pIntApplyDate,@pCrIntAmt,@pDrIntAmt,@pPenalIntAmt,@pFLDSIQInt,@pIntAccumAmt,@pIntInd7,@pCrIntInd,@pDrIntInd,@pPnlIntInd,@pAgClgAmt,@pTaxOnCrInt,@pTaxOnDrInt)  ")
+                    sql.AppendLine(" values(@Acno,@pBrCode,@pIntFromDate,@pToDate,@pIntApplyDate,@pCrIntAmt,@pDrIntAmt,@pPenalIntAmt,@pFLDSIQInt,@pIntAccumAmt,@pIntInd7,@pCrIntInd,@pDrIntInd,@pPnlIntInd,@pAgClgAmt,@pTaxOnCrInt,@pTaxOnDrInt)  ")
                     sql.AppendLine(" End")
                     sql.AppendLine(" End Try ")
                     sql.AppendLine(" BEGIN CATCH   ")
@@ -522,6 +520,7 @@ Partial Public Class DataCommon
                 sSql = "Drop Table tempdb..[" & TableName.Replace("]", "]]") & "]"
                 ExecuteQuery(sSql, pCloseConn, 180)
             End If
+            Return True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DropTempTableExist", "DataCommom", True)
