@@ -275,6 +275,10 @@ Partial Public Class DataCommon
                 " select @ScrollID=@tmpScrollID " & vbCrLf & _
                 " select @TDBatchNumber=@tmpTDBatchNo " & vbCrLf & _
                 " select @poutErrMsg='Success' " & vbCrLf & _
+                " if @TranCount=0 and XACT_STATE() = 1 " & vbCrLf & _
+                " Begin " & vbCrLf & _
+                " Commit TRANSACTION " & vbCrLf & _
+                " End " & vbCrLf & _
                 " return 1" & vbCrLf & _
                 " end" & vbCrLf & _
                 " --select @tmpAutoNo=isnull(max(auto),0)+1 from dailytransactions where branchcode=@BranchCode And trndate=@TrnDate and auto > 0 " & vbCrLf & _
@@ -437,7 +441,7 @@ Partial Public Class DataCommon
                 " @ErrorProcedure = ISNULL(ERROR_PROCEDURE(), '-');  " & vbCrLf & _
                 " select @poutErrMsg=ERROR_MESSAGE()  " & vbCrLf & _
                 " select @Auto=0  " & vbCrLf & _
-                " if @TranCount=0 and XACT_STATE() = -1  " & vbCrLf & _
+                " if @TranCount=0 and XACT_STATE() <> 0  " & vbCrLf & _
                 " begin  " & vbCrLf & _
                 " ROLLBACK TRANSACTION  " & vbCrLf & _
                 " End  " & vbCrLf & _
