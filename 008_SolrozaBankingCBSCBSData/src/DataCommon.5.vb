@@ -507,11 +507,11 @@ Partial Public Class DataCommon
                 ' reaches the rollback and re-raise below.
                 sSQL = sSQL & " BEGIN CATCH " & vbCrLf
                 sSQL = sSQL & " SELECT " & vbCrLf & " @ErrorMessage=ERROR_MESSAGE(), " & vbCrLf & " @ErrorNumber = ERROR_NUMBER(), " & vbCrLf & " @ErrorSeverity = ERROR_SEVERITY(), " & vbCrLf & " @ErrorState = ERROR_STATE(), " & vbCrLf & " @ErrorLine = ERROR_LINE(), " & vbCrLf & " @ErrorProcedure = ISNULL(ERROR_PROCEDURE(), '-'); " & vbCrLf & " select @poutErrMsg=ERROR_MESSAGE() " & vbCrLf & " select @Auto=0 " & vbCrLf
-                ' The rollback runs only when this procedure owns the transaction and it can no
-                ' longer be committed (XACT_STATE() = -1). The error is then raised again with its
+                ' The rollback runs only when this procedure owns the transaction and it is still
+                ' open (XACT_STATE() <> 0). The error is then raised again with its
                 ' original severity, so the caller still sees the failure. @Auto is set to 0 and
                 ' @poutErrMsg to the error text first.
-                sSQL = sSQL & " if @TranCount=0 and XACT_STATE() = -1 " & vbCrLf & " begin " & vbCrLf & " ROLLBACK TRANSACTION " & vbCrLf & " End " & vbCrLf
+                sSQL = sSQL & " if @TranCount=0 and XACT_STATE() <> 0 " & vbCrLf & " begin " & vbCrLf & " ROLLBACK TRANSACTION " & vbCrLf & " End " & vbCrLf
                 sSQL = sSQL & " RAISERROR( " & vbCrLf & " @ErrorMessage, " & vbCrLf & " @ErrorSeverity,1,@ErrorNumber,@ErrorSeverity,@ErrorState,@ErrorProcedure, @ErrorLine); " & vbCrLf & " END CATCH "
 
                 ' The SQL Server text keeps its vbCrLf breaks because it uses "--" comments, and
