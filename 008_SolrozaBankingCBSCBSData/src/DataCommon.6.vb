@@ -81,11 +81,11 @@ Partial Public Class DataCommon
                 strBuilder.AppendLine("    v_err_code          NUMBER; ")
                 strBuilder.AppendLine("    v_err_msg           VARCHAR2 (200); ")
                 strBuilder.AppendLine("    v_tmpAutoNo         NUMBER;   ")
-                strBuilder.AppendLine("    v_iX                NUMBER;   ")
-                strBuilder.AppendLine("    v_Credit            NUMBER;   ")
-                strBuilder.AppendLine("    v_Receipt           NUMBER;   ")
-                strBuilder.AppendLine("    v_Payment           NUMBER;   ")
-                strBuilder.AppendLine("    v_Debit             NUMBER;  ")
+                strBuilder.AppendLine("    v_iX                NUMBER := 0;   ")
+                strBuilder.AppendLine("    v_Credit            NUMBER := 0;   ")
+                strBuilder.AppendLine("    v_Receipt           NUMBER := 0;   ")
+                strBuilder.AppendLine("    v_Payment           NUMBER := 0;   ")
+                strBuilder.AppendLine("    v_Debit             NUMBER := 0;  ")
                 strBuilder.AppendLine("    v_TranCount         NUMBER;  ")
                 strBuilder.AppendLine("    v_ErrorMessage      NVARCHAR2(2000); ")
                 strBuilder.AppendLine("    v_ErrorNumber       NUMBER;  ")
@@ -268,7 +268,7 @@ Partial Public Class DataCommon
                 strSQL &= " WITH ENCRYPTION  " & vbNewLine
                 strSQL &= " AS  " & vbNewLine
                 strSQL &= " Declare @tmpAutoNo int  " & vbNewLine
-                ' numeric(1,0) is enough for the sign multiplier, which is only ever 1 or -1.
+                ' numeric(1,0) is enough for the sign multiplier, which is only ever 1, -1 or 0.
                 strSQL &= " Declare @iX numeric(1,0)  " & vbNewLine
                 strSQL &= " Declare @Credit money  " & vbNewLine
                 strSQL &= " Declare @Receipt    money  " & vbNewLine
@@ -303,7 +303,7 @@ Partial Public Class DataCommon
                 strSQL &= " Begin Try " & vbNewLine
                 ' The next number is the highest Auto for this branch and date plus 1, ignoring
                 ' rows with zero or negative Auto. The first transaction of a day gets 1.
-                strSQL &= " select @tmpAutoNo=isnull(max(auto),0)+1 from cashiertransactions where branchcode=@BranchCode And trndate=@TrnDate and auto > 0 " & vbNewLine
+                strSQL &= " select @tmpAutoNo=isnull(max(auto),0)+1 from cashiertransactions with (updlock, holdlock) where branchcode=@BranchCode And trndate=@TrnDate and auto > 0 " & vbNewLine
                 strSQL &= " insert into cashiertransactions(Auto,TrnDate,BranchCode,Acno,DepositNumber, " & vbNewLine
                 strSQL &= " CashierNumber,CashierID,TokenID,Amount,C10000,C5000,C2000,C1000,C500,C200,C100, " & vbNewLine
                 strSQL &= " C50,C25,C20,C10,C5,C2,C1,Coins,C99,OptionId,Status,Authorised,EntryNode,ToCashierNo, " & vbNewLine
@@ -318,6 +318,7 @@ Partial Public Class DataCommon
                 strSQL &= " select @Auto=@tmpAutoNo" & vbNewLine
                 strSQL &= " --Updation of cashier table " & vbNewLine
                 strSQL &= " Begin " & vbNewLine
+                strSQL &= " select @iX = 0, @Credit = 0, @Debit = 0, @Receipt = 0, @Payment = 0 " & vbNewLine
                 strSQL &= " If @CrDr = 1 Or ((@OptionId = 1 Or @OptionId = 9) And @OptionId = 0) Or @OptionId = 5 Or @OptionId = 6 Or @OptionId = 14 " & vbNewLine
                 strSQL &= " Begin " & vbNewLine
                 strSQL &= " select @iX = 1 " & vbNewLine
@@ -391,10 +392,10 @@ Partial Public Class DataCommon
                 strSQL &= "    select @poutErrMsg=ERROR_MESSAGE()  " & vbNewLine
                 strSQL &= "  select @Auto=0  " & vbNewLine
                 strSQL &= " -- RollBack Transaction  " & vbNewLine
-                ' The rollback happens only for a transaction this procedure opened and which can
-                ' no longer commit (XACT_STATE -1). Errors inside a caller's transaction are left
+                ' The rollback happens only for a transaction this procedure opened and which is
+                ' still active (XACT_STATE not 0). Errors inside a caller's transaction are left
                 ' for the caller to roll back.
-                strSQL &= " if @TranCount=0 and XACT_STATE() = -1 " & vbNewLine
+                strSQL &= " if @TranCount=0 and XACT_STATE() <> 0 " & vbNewLine
                 strSQL &= " Begin " & vbNewLine
                 strSQL &= " ROLLBACK TRANSACTION " & vbNewLine
                 strSQL &= " End " & vbNewLine
