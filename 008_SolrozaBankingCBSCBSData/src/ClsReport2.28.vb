@@ -988,12 +988,12 @@ Partial Public Class ClsReport2
                             l_SQLString = " select at.BranchCode,t.code,t.alphacode, " & _
                                            " " & GetIsNullForSQL() & "(sum(f.ClosingBalance),0) as OpBalance, " & _
                                            "" & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 and type<>21 and authorised" & _
-                                           " =1 and " & GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and crdr > 3  ),0)  as Debit,  " & _
+                                           " =1 and " & GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
                                            " " & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 " & _
                                            " and type<>21 and authorised =1 and  " & GetIsNullForSQL() & _
-                                           "(status,0) =0 and actype =t.Code and crdr < 4  ),0)  as Credit " & _
-                                           " from  AccountTypeBranchParameters at, accounttype t   left outer join " & _
-                                           " (Select scheme, sum(Depositamount) as ClosingBalance  from depositmaster" & _
+                                           "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
+                                           " from  accounttype t, AccountTypeBranchParameters at   left outer join " & _
+                                           " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance  from depositmaster" & _
                                            " where (depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
                                            "' or renewaldate < '" & GetDateStringForSQL(mvrReportFor) & _
                                            "') and dateofdeposit < '" & GetDateStringForSQL(mvrReportFor) & "' " & _
@@ -1001,7 +1001,7 @@ Partial Public Class ClsReport2
                                            "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & _
                                            "') " & " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
                                            "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
-                                           "')) group by scheme ) f on f.scheme = t.code " & _
+                                           "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
                                            " where(t.basetype = 6) and t.code in (" & mAcTypeList & ") and at.Code=t.Code and at.BranchCode between  " & _
                                            mBranchCode & " and  " & mToBrCode & _
                                            "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
@@ -1023,14 +1023,14 @@ Partial Public Class ClsReport2
                                         " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
                                         "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
                                         "' and type<26 and type<>21 and authorised =1 and " & _
-                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and crdr > 3  ),0)  as Debit,  " & _
+                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
                                         " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
                                         "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
                                         "' and type<26  and type<>21 and authorised =1 and  " & _
-                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and crdr < 4  ),0)  as Credit " & _
-                                        " from  AccountTypeBranchParameters at, accounttype t  " & _
+                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
+                                        " from  accounttype t, AccountTypeBranchParameters at  " & _
                                         " left outer join " & _
-                                        " (Select scheme, sum(Depositamount) as ClosingBalance " & _
+                                        " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance " & _
                                         " from depositmaster where ((depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
                                         "' and " & GetIsNullForSQL() & "(status,0)<> 3) or (renewaldate < '" & _
                                         GetDateStringForSQL(mvrReportFor) & "' and " & GetIsNullForSQL() & _
@@ -1040,7 +1040,7 @@ Partial Public Class ClsReport2
                                         "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & "') " & _
                                         " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
                                         "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
-                                        "')) group by scheme ) f on f.scheme = t.code " & _
+                                        "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
                                         " where(t.basetype = 6) and t.code in (" & mAcTypeList & _
                                         ") and at.Code=t.Code and at.BranchCode between  " & mBranchCode & _
                                         " and  " & mToBrCode & "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
