@@ -127,13 +127,14 @@ Partial Public Class ClsReport2
                     lsql = lsql & " and mt.entryNode=" & mTerminalNo
                 End If
 
-                If (mScrollDate.Month <> mScrollDateTo.Month OrElse mScrollDate.Year <> mScrollDateTo.Year) AndAlso mScrollDateTo <> mWorkingDate Then
-                    ' The date range spans two months and does not end on the working date, so the
-                    ' same query is repeated against the second month's table. Removing rs strips
+                If mScrollDate.Month <> mScrollDateTo.Month OrElse mScrollDate.Year <> mScrollDateTo.Year Then
+                    ' The date range spans two months, so the same query is repeated against the
+                    ' second month's table, named from its first day (the end date itself may be
+                    ' the working date, which maps to Dailytransactions). Removing rs strips
                     ' the INTO or CREATE TABLE clause, so only the first SELECT creates the temp
                     ' table. A range covering more than two months still reads only the first and
                     ' last month tables.
-                    rsMemTrn1 = " Union " & lsql.Replace(rs, "").Replace(rsActualMonth, GetTrnMonthTableName(mScrollDateTo, True))
+                    rsMemTrn1 = " Union " & lsql.Replace(rs, "").Replace(rsActualMonth, GetTrnMonthTableName(New Date(mScrollDateTo.Year, mScrollDateTo.Month, 1), True))
 
                 End If
 
