@@ -28,16 +28,19 @@ Partial Public Class ClsReport2
         Dim strtrnMonthly As String
         Dim GetReport As New clsCallReport
         mTableDate = ""
+        mTmp_AcMaster = ""
+        strtrnMonthly = ""
         Try
             ' DateSql is pasted between quotes into every date comparison below, so it must be a
             ' literal the database accepts.
             DateSql = GetDateStringForSQL(mworkingdate, False)
             If GetReport.GetReport(10160, RptFileTypeEnum.File, True) = True Then
                 If DBType = DataBaseTypeEnum.Oracle = True Then
-                    ' These names are fixed, real tables. Leftovers from an earlier run are
-                    ' dropped first so the Create table does not fail.
-                    mTmp_AcMaster = "tmpNPAOverDraft"
-                    strtrnMonthly = "trnMonthly"
+                    ' These are real tables, so each run gets its own names from the time, a
+                    ' random number and the terminal. Leftovers with the same names are dropped
+                    ' first so the Create table does not fail.
+                    mTmp_AcMaster = "tmpNPAOverDraft" & Now.ToString("hhmmss") & (Int(Rnd() * 1000)) & terminalid
+                    strtrnMonthly = "trnMonthly" & Now.ToString("hhmmss") & (Int(Rnd() * 1000)) & terminalid
                     DropTableExist(mTmp_AcMaster, True)
                     DropTableExist(strtrnMonthly, True)
                     strSQL = "Create table " & mTmp_AcMaster & " as " _
@@ -56,7 +59,7 @@ Partial Public Class ClsReport2
                     strSQL = "Create table " & strtrnMonthly & " as SELECT m.AcNo,m.TrnDate FROM MonthlyTransactions m," & mTmp_AcMaster & " t " _
                         & " WHERE m.BranchCode=" & mbranchcode & " AND m.AcNo=t.AcNo AND m.Status=0 AND m.Authorised=1 AND m.CrDr <= 3" _
                         & " AND m.TrnDate >= add_months('" & DateSql & "',-6) and m.TrnDate <> '" & DateSql & "'"
-                    strSQL = strSQL & " union all SELECT m.AcNo,m.TrnDate FROM MonthlyTransactions m," & mTmp_AcMaster & " t " _
+                    strSQL = strSQL & " union all SELECT m.AcNo,m.TrnDate FROM DailyTransactions m," & mTmp_AcMaster & " t " _
                             & " WHERE m.BranchCode=" & mbranchcode & " AND m.AcNo=t.AcNo AND m.Status=0 AND m.Authorised=1 AND m.CrDr <= 3"
                     ExecuteQuery(strSQL, False, 180)
 
@@ -72,7 +75,7 @@ Partial Public Class ClsReport2
                     & " (SELECT CASE WHEN COUNT(*)=0 THEN 1 ELSE 0 END FROM " & strtrnMonthly & " m WHERE m.AcNo=t.AcNo AND m.TrnDate BETWEEN  add_months('" & DateSql & "',-3) AND '" & DateSql & "' ) " _
                     & " AS Criteria2, " _
                     & " CASE WHEN  abs(" & GetIsNullForSQL() & "(t.ClearBalance,0)) > abs(" & GetIsNullForSQL() & "(t.totallimit,0))     then 1 else 0 END AS Criteria4  " _
-                    & ",CASE WHEN  Abs(" & GetIsNullForSQL() & "((Select Min(abs(ClosingBalance)) From Balances Where AcNo = t.AcNo And TrnDate BETWEEN DATEADD(m,-3,'" & DateSql & "') AND '" & DateSql & "' ),t.ClearBalance)) > Abs(" & GetIsNullForSQL() & "(t.totallimit,0)) THEN 1 ELSE 0 END  AS Criteria3  " _
+                    & ",CASE WHEN  Abs(" & GetIsNullForSQL() & "((Select Min(abs(ClosingBalance)) From Balances Where AcNo = t.AcNo And TrnDate BETWEEN add_months('" & DateSql & "',-3) AND '" & DateSql & "' ),t.ClearBalance)) > Abs(" & GetIsNullForSQL() & "(t.totallimit,0)) THEN 1 ELSE 0 END  AS Criteria3  " _
                     & ",(SELECT " & GetIsNullForSQL() & "(SUM(Amount),0) FROM InterestMaster im WHERE im.AcNo=t.AcNo AND im.IntNature=1 AND im.IntApplyDate BETWEEN  add_months('" & DateSql & "',-3) AND '" & DateSql & "' AND im.LastDtRec IS NULL)  AS CrAmtReqd  " _
                     & ",(SELECT " & GetIsNullForSQL() & "(SUM(Amount),0) - " & GetIsNullForSQL() & "(sum(AmountRec),0) FROM InterestMaster im WHERE im.AcNo=t.AcNo AND im.IntNature=1)  AS NewCrAmtReqd " _
                     & " FROM " & mTmp_AcMaster & " t , (SELECT Acno, " & GetIsNullForSQL() & "(SUM(Amount),0) as interest FROM InterestMaster im WHERE im.IntNature=1 AND im.IntApplyDate BETWEEN  Add_Months('" & DateSql & "',-3) AND '" & DateSql & "' group by acno) im where t.acno = im.acno(+)) a where Criteria4 + Criteria3 + Criteria2 + Criteria1 <> 0 order by Acno"
@@ -174,6 +177,9 @@ Partial Public Class ClsReport2
             End If
             If strtrnMonthly.Trim.Length <> 0 Then
                 DropTableExist(strtrnMonthly, True)
+            End If
+            If mTableDate.Trim.Length <> 0 Then
+                DropTableExist(mTableDate, True)
             End If
         End Try
 
