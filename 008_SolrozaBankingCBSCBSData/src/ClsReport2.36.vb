@@ -191,13 +191,14 @@ Partial Public Class ClsReport2
         Catch ex As Exception
             ' The error is wrapped with the function and module names and raised again. The
             ' Finally block still runs first.
+            blndata = False
             Throw LANVOVEXError(ex, mFunctionName, g_modName, True)
         Finally
             ' Cleanup runs only when blndata is False at exit. That covers the empty-result path,
             ' because Finally still runs after Exit Function, so the report opened by GetReport is
             ' closed and disposed. When blndata is True, the caller owns the returned report and
-            ' must dispose it. Because blndata is ByRef, if an exception is raised before it is
-            ' assigned, the value the caller passed in decides whether cleanup happens.
+            ' must dispose it. An exception sets blndata to False, so the report is released then
+            ' too, whatever value the caller passed in.
             If blndata = False AndAlso Not m_RES.m_Report Is Nothing Then
                 Try
                     m_RES.m_Report.Close()
@@ -393,6 +394,7 @@ Partial Public Class ClsReport2
             Exit Function
 
         Catch ex As Exception
+            blndata = False
             Throw LANVOVEXError(ex, mFunctionName, g_modName, True)
 
         Finally
@@ -522,6 +524,7 @@ Partial Public Class ClsReport2
             GetTrnDeletion = m_RES.m_Report
 
         Catch ex As Exception
+            blndata = False
             Throw LANVOVEXError(ex, mFunctionName, g_modName, True)
 
         Finally
