@@ -116,6 +116,7 @@ Partial Public Class ClsReport2
 
         Catch ex As Exception
             ' The Finally block still runs before the wrapped error reaches the caller.
+            blndata = False
             Throw LANVOVEXError(ex, "GetChequeBookIssue", g_modName, True)
         Finally
             ' Finally runs on every exit, including the early Exit Function paths. A report is
