@@ -448,13 +448,14 @@ PROC_EXIT:
 
         Catch UexPr
 
+            blndata = False
             Throw LANVOVEXError(UexPr, "GetOverDrawnDiscretion", g_modName, True)
 
         Finally
             ' This Finally block runs on every exit, including the GoTo jumps to PROC_EXIT and a
             ' rethrown error. The report is closed and disposed only while blndata is False. Since
-            ' blndata is set False here only when no rows come back, on other paths the value the
-            ' caller passed in decides.
+            ' blndata is set False here only when no rows come back or an error is rethrown, on
+            ' other paths the value the caller passed in decides.
             If blndata = False Then
                 If Not objclscallreport.m_Report Is Nothing Then
                     ' Close is guarded so Dispose still runs if closing fails.
