@@ -1893,6 +1893,7 @@ Partial Public Class ClsReport2
             ' includes a report object name missing from a report file, a failed DirectCast, and
             ' an OverflowException from CShort. The Finally block runs before the exception leaves
             ' the function.
+            BlnData = False
             Throw LANVOVEXError(ex, "GetExceptionalReport", g_modName, True)
         Finally
             ' Only case 46 gives strTempTable a value. Dropping it here runs after success, after
