@@ -40,7 +40,7 @@ Partial Public Class ClsReport2
             If objRep.GetReport(10220, RptFileTypeEnum.Report, True) Then
                 intColumnNo = 0
                 Do While True
-                    If VB.Trim(arrMonth(intColumnNo)) = "" Then Exit Do
+                    If VB.Trim(arrMonth(intColumnNo)) = "" OrElse VB.Trim(arrColumnNo(intColumnNo)) = "" Then Exit Do
                     If intColumnNo = 0 Then
                         tmpSql = tmpSql & " Select  '" & arrHeading(intColumnNo) & "' as Title, " & intColumnNo & " as PeriodNo, " & GetIsNullForSQL() & _
                         "(sum( " & GetIsNullForSQL() & "(DepositAmount,0) ),0) as DepAmt, " & GetIsNullForSQL() & " (count(*),0) as TotRec, a.scheme " & _
@@ -115,7 +115,7 @@ Partial Public Class ClsReport2
             " b.BankCode left outer join constituentBranch BR on B.BankCode = Br.CBCode and br.cbrcode = g.remconstituentbranchcode  Where a.acno = ac.acno" & _
             " and a.acno = g.acno and a.Auto = g.Auto and a.trndate = g.trndate  and g.paymentdate Between '" & ddPaidFromDate.ToString(SQLDATEFORMAT(False), usCulture) & _
             "' and '" & ddPaidToDate.ToString(SQLDATEFORMAT(False), usCulture) & "'  and a.status=0 and " & GetIsNullForSQL() & "(ac.status,0) <> 9 " & _
-                  "and a.acno =" & macno
+                  "and a.acno =" & macno & tmpString
             tmpstring2 = " order by a.acno,g.paymentdate "
 
             If ddPaidToDate = mworkingdate Then
@@ -176,8 +176,8 @@ Partial Public Class ClsReport2
                     "(c.EmpID,0) as EmpID,at.AccountName , at.code,at.alphacode,l.Principle, a.acno,a.Name as AcName,c.code as CustNo,c.Name,nvl(l.instalmentAmount,0)  as instalmentAmount ,   a.Openingdate as nextInstDate ," & _
                         "" & GetIsNullForSQL() & "(l.Dueinstalment,0) as Dueinstalment ,  " & GetIsNullForSQL() & "(l.PaidInstalment,0) as PaidInstalment  ,  " & GetIsNullForSQL() & "(i.rate1,0) as Rate1 ,  " & _
                     "nvl(bl.OpeningBalance,abs(am.clearbalance)) as clearbalance  from accounts a ,customer c ,accountmaster am ,accounttype at,loandetails l     left Outer Join" & _
-                   " (select nvl(rate1,0) as rate1 ,acno from intratemaster where  branchcode = " & mbranchcode & "  and rownum<2  order by startingdate ) i on  (i.acno = l.acno) " & _
-                        " Left Outer Join (Select  bl.OpeningBalance ,bl.Acno From Balances bl    where bl.BranchCode = " & mbranchcode & " and bl.trndate >=  '" & GetDateStringForSQL(mvarStDate, False) & "' and rownum<2  Order By TrnDate) bl on (l.Acno = bl.acno ) " & _
+                   " (select rate1, acno from (select nvl(rate1,0) as rate1 ,acno, row_number() over (partition by acno order by startingdate) as rn from intratemaster where  branchcode = " & mbranchcode & " ) where rn = 1 ) i on  (i.acno = l.acno) " & _
+                        " Left Outer Join (Select OpeningBalance, Acno From (Select  bl.OpeningBalance ,bl.Acno, row_number() over (partition by bl.Acno order by bl.TrnDate) as rn From Balances bl    where bl.BranchCode = " & mbranchcode & " and bl.trndate >=  '" & GetDateStringForSQL(mvarStDate, False) & "' ) where rn = 1 ) bl on (l.Acno = bl.acno ) " & _
                        "where " & GetIsNullForSQL() & "(a.status,0) <> 9     and a.acno = l.acno and a.branchcode = l.branchcode and a.customernumber = c.code and am.acno = a.acno and am.branchcode = a.branchcode and at.code = a.actype   and l.branchcode = " & mbranchcode & " and a.basetype = 5 and at.code between " & pFAcType & " and " & pTAcType & "" & _
                         "  and    l.LoanMaturityDate between '" & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "'  and c.empid  between " & pFAcno & " and " & pTAcno & "" & _
                        "  order by c.empid  "
