@@ -56,6 +56,7 @@ Partial Public Class ClsReport2
                 ' Null status is tested explicitly because "<> 9" alone would also drop rows
                 ' whose status is null.
                 sbSQL.Append(" and (a.status is null or a.status <> 9) ")
+                sbSQL.Append(mCriteria)
                 ' Each condition added here extends the ON clause of the join to accounts, so
                 ' it has to be appended before the next "inner join" text. For example,
                 ' instCriteria 1 with noOfInst 3 keeps loans where due minus paid instalments
@@ -81,7 +82,6 @@ Partial Public Class ClsReport2
                 sbSQL.Append(" inner join customer c on a.customernumber = c.code ")
                 sbSQL.Append(" inner join accountmaster am on a.acno = am.acno ")
                 sbSQL.Append(" left outer join inpaparameter inpa on am.npacode = inpa.code and " & mGenField & "(am.npasubcode,0) = " & mGenField & "(inpa.npasubcode,0) ")
-                sbSQL.Append(mCriteria)
                 ' Only rural banks get a WHERE clause, which keeps accounts with a nonzero
                 ' clear balance or accumulated interest. Other banks list every matching
                 ' account.
