@@ -100,11 +100,11 @@ Partial Public Class ClsReport2
                     If mSelType = 1 Then
 
                         sSql = "select " & GetIsNullForSQL() & "(O.DueSilentInterest,0) -  " & GetIsNullForSQL() & "(O.RecSilentInterest,0) As Silentinterest  From OverDueHistory O " & _
-            " Where O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where TrnDate >= '" & GetDateStringForSQL(mFDate, False) & "' ) " & _
+            " Where O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where acno=" & dblStartAcNo & " and TrnDate >= '" & GetDateStringForSQL(mFDate, False) & "' ) " & _
             " and acno=" & dblStartAcNo
                     Else
                         sSql = "select " & GetIsNullForSQL() & "(O.DueSilentCharges,0) As SilentCharges   From OverDueHistory O " & _
-         " Where O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where TrnDate >= '" & GetDateStringForSQL(mFDate, False) & "' ) " & _
+         " Where O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where acno=" & dblStartAcNo & " and TrnDate >= '" & GetDateStringForSQL(mFDate, False) & "' ) " & _
          " and acno=" & dblStartAcNo
                     End If
 
