@@ -72,7 +72,7 @@ Partial Public Class clsReport4
                     ' below 26.
                     If iForInterest = 1 Then
                         strADField = " " & GetIsNullForSQL() & "((select Sum(IsNull(O.DueSilentInterest,0) -  IsNull(O.RecSilentInterest,0)) As OpBAL" & _
-                                     " From OverDueHistory O Where O.AcNo = A.AcNo And O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where TrnDate >= '" & GetDateStringForSQL(mvarStDate, False) & "')),0) as OpBAL "
+                                     " From OverDueHistory O Where O.AcNo = A.AcNo And O.TrnDate = (Select Min(O2.TrnDate) From OverDueHistory O2 Where O2.AcNo = O.AcNo And O2.TrnDate >= '" & GetDateStringForSQL(mvarStDate, False) & "')),0) as OpBAL "
                     Else
                         ' This takes the earliest Balances row on or after the start date, ordered
                         ' by TrnDate, and falls back to the clear balance.
