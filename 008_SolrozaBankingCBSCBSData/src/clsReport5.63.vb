@@ -278,9 +278,9 @@ Partial Public Class clsReport5
                 ' received gives 300. When there is no history row, or the result is exactly 0,
                 ' the CASE above falls back to accountmaster.Silentinterest.
                 strSQL.Append(" loandetails l Left Outer Join (select Acno, " & isNull & "(O.DueSilentInterest,0) -  " & isNull & "(O.RecSilentInterest,0) As Silentinterest  ")
-                ' One snapshot date is shared by all accounts: the earliest OverDueHistory date on
-                ' or after acOpenToDate. Accounts with no row on that date get no P match.
-                strSQL.Append(" From OverDueHistory O Where O.TrnDate = (Select Min(TrnDate) From OverDueHistory Where TrnDate >= '" & GetDateStringForSQL(acOpenToDate, False) & "' ) ) P On P.AcNo = l.AcNo ")
+                ' Each account's snapshot is its earliest OverDueHistory date on or after
+                ' acOpenToDate. Accounts with no row from that date on get no P match.
+                strSQL.Append(" From OverDueHistory O Where O.TrnDate = (Select Min(O2.TrnDate) From OverDueHistory O2 Where O2.AcNo = O.AcNo And O2.TrnDate >= '" & GetDateStringForSQL(acOpenToDate, False) & "' ) ) P On P.AcNo = l.AcNo ")
                 strSQL.Append(" where c.empid between " & empFromCode & " and " & empToCode)
                 strSQL.Append(" and a.basetype=" & 5 & " and a.actype between " & fromAcType & " and " & toAcType)
                 ' Closed accounts (status 9) are still listed when they closed on or after the
