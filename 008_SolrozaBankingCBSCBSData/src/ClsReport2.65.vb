@@ -42,7 +42,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                 ' The union takes its column names from this first select, so deposit rows land in
                 ' actype, rate1 and OutBal too and the outer ORDER BY sorts both kinds alike.
                 ' detSumm is returned as a constant column for the layout to read.
-                mSql.Append(" select " & detSumm & " detSumm,* from (select a.basetype,a.acno,a.name,a.actype ,at.AccountName, i.rate1,  am.ClearBalance as OutBal,0.0 as DueInterest,0 as interestindicator ")
+                mSql.Append(" select " & detSumm & " detSumm,a.* from (select a.basetype,a.acno,a.name,a.actype ,at.AccountName, i.rate1,  am.ClearBalance as OutBal,0.0 as DueInterest,0 as interestindicator ")
                 mSql.Append(" from IntRateMaster i,AccountMaster am,Accounts a ,AccountType at ")
                 ' Head office sees every branch; any other branch sees only its own accounts.
                 mSql.Append(" where a.acno = am.acno and i.acno = a.acno " & IIf(mbranchcode <> HOBRANCHCODE, " and a.branchcode= " & mbranchcode, ""))
@@ -97,8 +97,10 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "  Interest RateWise Report (" & IIf(detSumm = 1, "Detail", "Summary") & ") As on date " & mworkingdate
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = userid & " / " & terminalid
+                blnData = True : GetIntRateWiseRegister = rptObj.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True : GetIntRateWiseRegister = rptObj.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetIntRateWiseRegister", g_modName, True)
         Finally
