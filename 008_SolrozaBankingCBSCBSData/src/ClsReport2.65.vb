@@ -170,8 +170,10 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Advance Register for period of " & fromDate.ToString("dd/MM/yyyy") & " and " & toDate.ToString("dd/MM/yyyy") & " AS on " & mworkingdate.ToString("dd/MM/yyyy")
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(rptObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = userid & " / " & terminalid
+                blnData = True : GetODInterestRegister = rptObj.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True : GetODInterestRegister = rptObj.m_Report
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetODInterestRegister", g_modName, True)
