@@ -129,7 +129,7 @@ Partial Public Class ClsReport2
                 Case 3
                     sType_Shift = "  temp.basetype<>1 "
             End Select
-            sType_Shift &= " and " & GetIsNullForSQL() & " (temp.SubTypeInd ,0)=0"
+            sType_Shift &= If(sType_Shift = "", "", " and ") & GetIsNullForSQL() & " (temp.SubTypeInd ,0)=0"
 
             ' mFields holds the null-replacement function, so the account counts default to 0.
             ' crTotal and drTotal stay NULL when a branch and type has no transactions.
