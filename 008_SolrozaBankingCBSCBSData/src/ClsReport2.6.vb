@@ -101,7 +101,7 @@ Partial Public Class ClsReport2
 
                 If (creportobject.GetReport((ReportId.Rpt_RemDDCanReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
 
-                    If mopttype = 1 Then
+                    If mopttype = 1 Or mopttype = 2 Or mopttype = 3 Then
 
 
                         mcolqry = " select " & GetIsNullForSQL() & "(f.Commission,0) as Commission ,"
@@ -302,7 +302,7 @@ BLNNODATA:
 
                 If (creportobject.GetReport((ReportId.Rpt_RemDDDUpReg), Solroza.Banking.CBS.Enums.EnumClass.RptFileTypeEnum.Crystal_Report_Active, True)) Then
 
-                    If mopttype = 1 Then
+                    If mopttype = 1 Or mopttype = 2 Or mopttype = 3 Then
 
 
                         mcolqry = " select " & GetIsNullForSQL() & "(f.Commission,0) as Commission ,"
