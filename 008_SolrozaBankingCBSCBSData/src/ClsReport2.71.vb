@@ -355,7 +355,7 @@ Partial Public Class ClsReport2
                 ' The inner join keeps only balances for account-days that have a transaction
                 ' in trnMonthTbl. The final select therefore finds a closing balance only on
                 ' transaction rows.
-                sQry = " select closingbalance,b.trndate,b.acno into " & balanceTblNew & " from  " & balanceTbl & " b inner join " & trnMonthTbl & " a" & _
+                sQry = " select distinct closingbalance,b.trndate,b.acno into " & balanceTblNew & " from  " & balanceTbl & " b inner join " & trnMonthTbl & " a" & _
                         " on a.acno = b.acno and a.trndate = b.trndate  and b.trndate between '" & GetDateStringForSQL(fromDate, False) & "' and '" & GetDateStringForSQL(toDate, False) & "' "
                 ExecuteQuery(sQry, False, 180)
 
@@ -415,6 +415,9 @@ Partial Public Class ClsReport2
                 Catch ex As Exception
                 End Try
 
+            Else
+                blnData = False
+                Return Nothing
             End If
 
 
