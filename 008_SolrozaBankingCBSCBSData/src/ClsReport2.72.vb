@@ -381,6 +381,8 @@ Partial Public Class ClsReport2
                 ' When no rows are left, blndata becomes False and no report is returned.
                 If dt1.Rows.Count <= 0 Then
                     blndata = False
+                    RPT.m_Report.Close()
+                    RPT.m_Report.Dispose()
                     Return Nothing
                 End If
 
