@@ -4,7 +4,8 @@
 -- dReturnReason, dInwardClearingFile, dInwardReturn, dOutwardReturn) and the business classes read
 -- and write them. Batches are split on lines holding just GO.
 
--- Other banks' codes in a clearing city (bClearingBanks); key city + code as dClearingBanks reads it.
+-- Other banks' codes in a clearing city (bClearingBanks); key city + code as dClearingBanks reads it;
+-- BranchCode as the advance cheque list (ClsReport2.GetAdvanceChequeList) reads it.
 CREATE TABLE ClearingBanks (
   CityCode smallint NOT NULL,
   Code int NOT NULL,
@@ -22,6 +23,7 @@ CREATE TABLE ClearingBanks (
   ClgHouse4 char(1),
   Status smallint,
   IsSelfBank smallint,
+  BranchCode int,
   PRIMARY KEY (CityCode, Code)
 )
 GO
