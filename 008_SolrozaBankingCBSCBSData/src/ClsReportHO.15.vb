@@ -106,13 +106,13 @@ Partial Public Class ClsReportHO
                             StringToRs(rstemp, recData)
                             recData = "Generate Today Cancel DD Entry : " & IIf(Not IsDBNull(rspara(i)("GenerateCancelEntry")) AndAlso rspara(i)("GenerateCancelEntry") <> 0, "Y", "N") & GetSpace(3)
                             If Not IsDBNull(rspara(i)("BranchwiselimitCheck")) Then
-                                recData = recData & "BranchWise Limit Check : " & IIf(rspara(i)("BranchwiselimitCheck") = True, "Y", "N") & GetSpace(3)
+                                recData = recData & "BranchWise Limit Check : " & IIf(rspara(i)("BranchwiselimitCheck") = 1, "Y", "N") & GetSpace(3)
                             End If
                             If Not IsDBNull(rspara(i)("ProtectionNoApplicable")) Then
-                                recData = recData & " Protection No. Applicable : " & IIf(rspara(i)("ProtectionNoApplicable") = True, "Y", "N") & GetSpace(3)
+                                recData = recData & " Protection No. Applicable : " & IIf(rspara(i)("ProtectionNoApplicable") = 1, "Y", "N") & GetSpace(3)
                             End If
                             If Not IsDBNull(rspara(i)("HYBaltransferToHO")) Then
-                                recData = recData & " HY Balance Transfer To HO : " & IIf(rspara(i)("HYBaltransferToHO") = True, "Y", "N")
+                                recData = recData & " HY Balance Transfer To HO : " & IIf(rspara(i)("HYBaltransferToHO") = 1, "Y", "N")
                             End If
                             StringToRs(rstemp, recData)
                             recData = "Credit Schedule No : " & rspara(i)("CreditSchNo") & GetSpace(40 - FindLen(rspara(i)("CreditSchNo") & "")) & "Debit Schedule No : " & rspara(i)("DebitSchNo")
