@@ -14,8 +14,8 @@ Partial Public Class ClsReportBr1
 
     ''' <summary>
     ''' Builds the group balance report for one date. blndata comes back False with no report when
-    ''' the query returns no rows; otherwise it is True. pType 1 or 2 picks which report footer
-    ''' section shows, and any other value leaves the footers as designed.
+    ''' the query returns no rows or the layout cannot be loaded; otherwise it is True. pType 1 or 2
+    ''' picks which report footer section shows, and any other value leaves the footers as designed.
     ''' </summary>
     Public Function getGrpBalance(ByRef blndata As Boolean, ByVal vardate As Date, ByVal branchid As Integer, ByVal bankname As String, ByVal branchname As String, ByVal cityname As String, ByVal userid As String, ByVal terminalid As Integer, ByVal workingdate As DateTime, Optional ByVal pType As Integer = 0) As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim dGroupBalanceAccounts As New dGroupBalanceAccounts
@@ -61,6 +61,9 @@ Partial Public Class ClsReportBr1
                     clsCallReport.m_Report.DataDefinition.FormulaFields.Item("BaseCurrency").Text = "'" & dBranchMaster.GetBranchBaseCurrency(branchid) & "'"
                 Catch ex As Exception
                 End Try
+            Else
+                blndata = False
+                Exit Function
             End If
             blndata = True
             getGrpBalance = clsCallReport.m_Report
@@ -109,6 +112,9 @@ Partial Public Class ClsReportBr1
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Now).ToString("hh:mm:ss")
                 Catch ex As Exception
                 End Try
+            Else
+                blndata = False
+                Exit Function
             End If
             blndata = True
             getFDIntApplyRpt = Clscallreport.m_Report
@@ -168,6 +174,9 @@ Partial Public Class ClsReportBr1
                     CType(Clscallreport.m_Report.ReportDefinition.Areas.Item("PageFooterArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = "System Date : " & workingdate.ToString("dd/MMM/yyyy") & " Time : " & (Now).ToString("hh:mm:ss")
                 Catch ex As Exception
                 End Try
+            Else
+                blndata = False
+                Exit Function
             End If
             blndata = True
             getFDIntApplySumRpt = Clscallreport.m_Report
