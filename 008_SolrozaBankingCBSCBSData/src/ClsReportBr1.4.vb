@@ -242,8 +242,7 @@ Partial Public Class ClsReportBr1
         Dim MailMsg As New Net.Mail.MailMessage
         Dim mailobj As New Net.Mail.SmtpClient
         Try
-            ' If GetReport returns False, nothing is exported or sent, yet blndata is still set to
-            ' True below.
+            ' If GetReport returns False, nothing is exported or sent, and blndata comes back False.
             If clsrpt.GetReport(9003, EnumClass.RptFileTypeEnum.CBO, True) = True Then
                 clsrpt.m_Report.Database.Tables(0).SetDataSource(rs)
 
@@ -281,8 +280,11 @@ Partial Public Class ClsReportBr1
                     ' Finally block still releases the message and attachment.
                     mailobj.Send(MailMsg)
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
-            ' This flag is set whenever no exception occurred, whether or not a mail went out.
+            ' This flag is set once the mail has gone out.
             blndata = True
             getCustomerMailList = clsrpt.m_Report
         Catch ex As Exception
@@ -331,9 +333,10 @@ Partial Public Class ClsReportBr1
                     End Try
 
                 End With
+            Else
+                blndata = False
+                Exit Function
             End If
-            ' Set to True even when GetReport fails, in which case clsrpt.m_Report is returned as
-            ' GetReport left it.
             blndata = True
             getCustomerMailListRpt = clsrpt.m_Report
         Catch ex As Exception
