@@ -44,9 +44,10 @@ Partial Public Class ClsReportHO
             ' dailytransactions is listed.
             If mScrollDate <> mWorkingDate Then
                 MonthlyTrn = "MonthlyTransactions"
-                ' The Oracle and SQL Server texts differ in nvl/rownum against IsNull/top 1. On
-                ' the historical branch only the Oracle text compares currency codes through
-                ' UPPER. Keep the two in step when changing columns or filters.
+                ' The Oracle and SQL Server texts differ in nvl against IsNull, and the SQL
+                ' Server text adds top 1. On the historical branch only the Oracle text compares
+                ' currency codes through UPPER. Keep the two in step when changing columns or
+                ' filters.
                 If DBType = DataBaseTypeEnum.ORACLE Then
                     strsql = "select m.name,scrollid,mt.amount as cramt,mt.acno,mt.actype,mt.crdr, " & _
                         " (select Sum(b.Amount) from " & MonthlyTrn & " b where b.scrollid=mt.scrollid and b.branchcode = mt.branchcode and b.scrollid>0 and  b.crdr=3 and nvl(b.status,0)=0 and b.type<26 and mt.authorised= 1 and trndate='" & GetDateStringForSQL(mScrollDate, False) & "') as crdr3amt, " & _
