@@ -256,14 +256,14 @@ Public Class dTouchScreen
                        " order by a.acno "
             ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
                 strQuery = " Select T.BaseType,a.acno as acn,A.name, " & _
-                        " nvl(b.clearbalance,0) as rbal,nvl(b.pendingclg,0) as pclg,0 as dpwr,(nvl(b.clearbalance,0)+ " & _
-                        " nvl(b.pendingclg,0) + nvl(b.shadowcr,0) - nvl(b.shadowdr,0) + " & _
-                        " nvl(b.accumulatedint,0) - nvl(b.freezingamount,0)) as fund, " & _
+                        " IIf(IsNull(b.clearbalance),0,b.clearbalance) as rbal,IIf(IsNull(b.pendingclg),0,b.pendingclg) as pclg,0 as dpwr,(IIf(IsNull(b.clearbalance),0,b.clearbalance)+ " & _
+                        " IIf(IsNull(b.pendingclg),0,b.pendingclg) + IIf(IsNull(b.shadowcr),0,b.shadowcr) - IIf(IsNull(b.shadowdr),0,b.shadowdr) + " & _
+                        " IIf(IsNull(b.accumulatedint),0,b.accumulatedint) - IIf(IsNull(b.freezingamount),0,b.freezingamount)) as fund, " & _
                         " 0 as limit,a.Acno " & _
-                        " from Accounts A,AccountType T, customer C, accountmaster b " & _
-                        " Where a.AcType = t.code and a.currencycode=t.currencycode and a.customernumber = c.code and a.acno=b.acno(+) " & _
+                        " from (Accounts A left join accountmaster b on a.acno=b.acno), AccountType T, customer C " & _
+                        " Where a.AcType = t.code and a.currencycode=t.currencycode and a.customernumber = c.code " & _
                         " and a.customernumber = " & lngCustNo & " and " & _
-                        " IsNull(a.status,0)<>9 and a.basetype between 1 and 6 " & _
+                        " IIf(IsNull(a.status),0,a.status)<>9 and a.basetype between 1 and 6 " & _
                         " order by a.acno "
             End If
             Rs = OpenDataTable(strQuery, TableName, True)
@@ -317,13 +317,13 @@ Public Class dTouchScreen
                     " a.acno =c.acno and a.acno = " & dblAcNo
             ElseIf DBType = EnumClass.DataBaseTypeEnum.MSACCESS Then
                 strQuery = " select a.acno,a.actype,b.basetype,a.name,a.openingbalance, " & _
-                    " nvl(c.accumulatedint,0) as accumulatedint,nvl(c.interestind7,0) as interestind7, " & _
-                    " nvl(c.npainterest,0) as npainterest, " & _
-                    " nvl(c.pendingclg,0) as pendingclg, " & _
-                    " nvl(c.withballimit,0) as withballimit,nvl(c.clearbalance,0) as clearbalance,f.descr as ModeOfOperation, " & _
+                    " IIf(IsNull(c.accumulatedint),0,c.accumulatedint) as accumulatedint,IIf(IsNull(c.interestind7),0,c.interestind7) as interestind7, " & _
+                    " IIf(IsNull(c.npainterest),0,c.npainterest) as npainterest, " & _
+                    " IIf(IsNull(c.pendingclg),0,c.pendingclg) as pendingclg, " & _
+                    " IIf(IsNull(c.withballimit),0,c.withballimit) as withballimit,IIf(IsNull(c.clearbalance),0,c.clearbalance) as clearbalance,f.descr as ModeOfOperation, " & _
                     " g.descr as StatusDesc, c.ShadowCR , c.ShadowDR " & _
-                    " from accounts a,accounttype b, operationmode f, accountstatus g, accountmaster c " & _
-                    " Where a.actype = b.code and a.currencycode=b.currencycode and a.operationmode = f.code(+) and a.status = g.code(+) " & _
+                    " from ((accounts a left join operationmode f on a.operationmode = f.code) left join accountstatus g on a.status = g.code), accounttype b, accountmaster c " & _
+                    " Where a.actype = b.code and a.currencycode=b.currencycode " & _
                     " and a.acno =c.acno and a.acno = " & dblAcNo
             End If
             Rs = OpenDataTable(strQuery, TableName, True)
@@ -464,6 +464,9 @@ Public Class dTouchScreen
             End If
             objBranchMaster = Nothing
             sQuery = "select " & dbHelper.GetFieldNames("fdinterestrate") & " from fdinterestrate where expirydate >='" & Format(sBDate, "dd-mmm-yyyy") & "'"
+            If Not intRatePattern = 0 Then
+                sQuery = sQuery & " and PatternNumber = " & intRatePattern
+            End If
             rs = OpenDataTable(sQuery, TableName, True)
             ' No matching rate rows returns Nothing, not an empty table.
             If rs.Rows.Count <= 0 Then
