@@ -220,8 +220,8 @@ Partial Public Class DataCommon
             sql.AppendLine("			ELSE IF @TrnType = 2  ")
             sql.AppendLine("			BEGIN  ")
             sql.AppendLine("				SET @STemp = @STemp + ' AND a.Type<27 AND a.Type>0 AND IsNull(a.SystemGenerated,0) = 1 '  ")
-            ' @pDayEB is looked at only when @TrnType is 2. In this insert, a value other than
-            ' 1 or 2 adds no VoucherTakenFrom filter.
+            ' @pDayEB is looked at only when @TrnType is 2. A value other than 1 or 2 adds no
+            ' VoucherTakenFrom filter, here and in the three record sets.
             sql.AppendLine("				IF @pDayEB = 1  ")
             sql.AppendLine("				BEGIN  ")
             sql.AppendLine("					SET @STemp = @STemp + ' AND a.VoucherTakenFrom = 195 '  ")
@@ -526,7 +526,7 @@ Partial Public Class DataCommon
             sql.AppendLine("			BEGIN  ")
             sql.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom = 195 '  ")
             sql.AppendLine("			END  ")
-            sql.AppendLine("			ELSE  ")
+            sql.AppendLine("			If @pDayEB = 2  ")
             sql.AppendLine("			BEGIN  ")
             sql.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom IN (191,192) '  ")
             sql.AppendLine("			END  ")
@@ -608,7 +608,7 @@ Partial Public Class DataCommon
             sql.AppendLine("			BEGIN  ")
             sql.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom = 195 '  ")
             sql.AppendLine("			END  ")
-            sql.AppendLine("			ELSE  ")
+            sql.AppendLine("			If @pDayEB = 2  ")
             sql.AppendLine("			BEGIN  ")
             sql.AppendLine("				SET @tmpStr = @tmpStr + ' and a.VoucherTakenFrom in (191,192) '  ")
             sql.AppendLine("			END  ")
