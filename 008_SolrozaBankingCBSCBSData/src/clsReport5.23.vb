@@ -197,12 +197,14 @@ Partial Public Class clsReport5
                         mQry3 = mQry3 & " and a.branchcode = " & mBranchCode
                     End If
 
-                    ' TrnType 1 keeps user entries and 2 keeps only system-generated ones; any
-                    ' other value keeps both. A NULL SystemGenerated counts as 0.
+                    ' TrnType 1 keeps user entries and 2 keeps only system-generated ones, taking
+                    ' in type 26 as the queries below do; any other value keeps both. A NULL
+                    ' SystemGenerated counts as 0.
                     If TrnType = 1 Then
                         mQry3 = mQry3 & " and " & isNull & "(a.SystemGenerated,0) <>1 "
                     ElseIf TrnType = 2 Then
                         mQry3 = mQry3 & " and " & isNull & "(a.SystemGenerated,0)=1 "
+                        mQry3 = Replace(mQry3, "a.type<26", "a.type<27")
                     End If
 
                     ' A terminal equal to HOBRANCHCODE means all terminals, as the title states.
@@ -718,11 +720,13 @@ Partial Public Class clsReport5
                     Else
 
                         ' For clearing type "(3)" or the full list, ClearingTransactions c is
-                        ' joined by account so its status can be read. The c.clgType text is
-                        ' appended straight after "on g.acno = c.acno" and so becomes part of that
-                        ' ON clause. It limits which c rows join, not which rows are summed.
+                        ' joined so its status can be read: a clearing row points at its daily
+                        ' entry, and so at that entry's TrnClgDetails row, through ValueAuto and
+                        ' ValueDate. The c.clgType text is appended straight after the join and so
+                        ' becomes part of that ON clause. It limits which c rows join, not which
+                        ' rows are summed.
                         If ClgTypeCond.ToString.Trim = "(3)" Or ClgTypeCond.ToString.Trim = "(0,1,2,3,4,5,6)" Then
-                            srtsystemUser = srtsystemUser & "dailytransactions a,accounttype p, TrnClgDetails g left outer join ClearingTransactions c on g.acno = c.acno "
+                            srtsystemUser = srtsystemUser & "dailytransactions a,accounttype p, TrnClgDetails g left outer join ClearingTransactions c on g.auto = c.valueauto and g.trndate = c.valuedate and g.branchcode = c.branchcode "
                             If mMonthly = False Then
                                 If ClgTypeCond.ToString.Trim = "(3)" Then
                                     srtsystemUser = srtsystemUser & " and c.clgType in (3)"
@@ -804,9 +808,9 @@ Partial Public Class clsReport5
                 If TrnType = 2 Then
                     srtsystemUser = Replace(srtsystemUser, "a.type<26", "a.type<27")
                     If pDayEB = 1 Then
-                        srtsystemUser = srtsystemUser & " and a.VoucherTakenFrom = 195 "
+                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
                     ElseIf pDayEB = 2 Then
-                        srtsystemUser = srtsystemUser & " and a.VoucherTakenFrom in (191,192 ) "
+                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
                     End If
                 End If
 
@@ -903,7 +907,7 @@ Partial Public Class clsReport5
                         ' As in the account summary, the c.clgType text lands in the LEFT JOIN's
                         ' ON clause.
                         If ClgTypeCond.ToString.Trim = "(3)" Or ClgTypeCond.ToString.Trim = "(0,1,2,3,4,5,6)" Then
-                            srtsystemUser = srtsystemUser & "dailytransactions a,transactiontype t, TrnClgDetails g  left outer join ClearingTransactions c on g.acno = c.acno  "
+                            srtsystemUser = srtsystemUser & "dailytransactions a,transactiontype t, TrnClgDetails g  left outer join ClearingTransactions c on g.auto = c.valueauto and g.trndate = c.valuedate and g.branchcode = c.branchcode  "
 
                             If mMonthly = False Then
                                 If ClgTypeCond.ToString.Trim = "(3)" Then
@@ -988,9 +992,9 @@ Partial Public Class clsReport5
                 If TrnType = 2 Then
                     srtsystemUser = Replace(srtsystemUser, "a.type<26", "a.type<27")
                     If pDayEB = 1 Then
-                        srtsystemUser = srtsystemUser & " and a.VoucherTakenFrom = 195 "
+                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
                     ElseIf pDayEB = 2 Then
-                        srtsystemUser = srtsystemUser & " and a.VoucherTakenFrom in (191,192 ) "
+                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
                     End If
                 End If
 
@@ -1050,9 +1054,9 @@ Partial Public Class clsReport5
                 If TrnType = 2 Then
                     Str = Replace(Str, "a.type<26", "a.type<27")
                     If pDayEB = 1 Then
-                        Str = Str & " and a.VoucherTakenFrom = 195 "
+                        Str = Replace(Str, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
                     ElseIf pDayEB = 2 Then
-                        Str = Str & " and a.VoucherTakenFrom in (191,192 ) "
+                        Str = Replace(Str, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
                     End If
                 End If
 
