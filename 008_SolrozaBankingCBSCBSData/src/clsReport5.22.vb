@@ -134,14 +134,14 @@ Partial Public Class clsReport5
                     If DBType = EnumClass.DataBaseTypeEnum.SQLSERVER Then
                         ' "top 1" here and "rownum < 2" on Oracle keep each subquery to one value
                         ' when several branches share a city code.
-                        tmpCrQry = tmpCrQry & " (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode) as cbname,a.clgbranch, (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.bankcode) as cbrname, " & _
+                        tmpCrQry = tmpCrQry & " (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode) as cbname,a.clgbranch, (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.branchcode) as cbrname, " & _
                         " a.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.currencyAmount as amount,a.entrynode, " & _
                         " (select alphacode from users where code = a.operator) as opr, " & _
                         " (select alphacode from users where code = a.supervisor) as spr,a.CurrencyCode,a.actype " & _
                         " from clearingtransactions a,accounts s,accounttype p,transactiontype t "
 
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                        tmpCrQry = tmpCrQry & " (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode and rownum <2) as cbname,a.clgbranch, (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.bankcode and rownum < 2) as cbrname, " & _
+                        tmpCrQry = tmpCrQry & " (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = a.bankcode and y.code=a.branchcode and rownum <2) as cbname,a.clgbranch, (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=a.clgbranch and z.bankcode=a.bankcode and y.code =a.branchcode and rownum < 2) as cbrname, " & _
                         " a.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.currencyAmount as amount,a.entrynode, " & _
                         " (select alphacode from users where code = a.operator) as opr, " & _
                         " (select alphacode from users where code = a.supervisor) as spr,a.CurrencyCode,a.actype " & _
@@ -178,12 +178,12 @@ Partial Public Class clsReport5
                     End If
 
                     If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
-                        tmpCrQry = tmpCrQry & " (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = g.bankcode and y.code=a.branchcode and rownum < 2) as cbname,g.branch as clgbranch, (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =g.bankcode and rownum < 2) as cbrname, " & _
+                        tmpCrQry = tmpCrQry & " (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = g.bankcode and y.code=a.branchcode and rownum < 2) as cbname,g.branch as clgbranch, (select ltrim(rtrim(z.name)) || ' (' || cast(z.code as varchar(10)) || ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =a.branchcode and rownum < 2) as cbrname, " & _
                                     " g.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.amount,a.entrynode, " & _
                                     " (select alphacode from users where code = a.operator) as opr, " & _
                                     " (select alphacode from users where code = a.supervisor) as spr,a.currencyCode,a.actype "
                     Else
-                        tmpCrQry = tmpCrQry & " (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = g.bankcode and y.code=a.branchcode) as cbname,g.branch as clgbranch, (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =g.bankcode) as cbrname, " & _
+                        tmpCrQry = tmpCrQry & " (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbanks z, branchmaster y where z.citycode =y.citycode and z.code = g.bankcode and y.code=a.branchcode) as cbname,g.branch as clgbranch, (select top 1 ltrim(rtrim(z.name)) + ' (' + cast(z.code as varchar) + ')' from clearingbranches z, branchmaster y where z.citycode =y.citycode and z.code=g.branch and z.bankcode=g.bankcode and y.code =a.branchcode) as cbrname, " & _
                                     " g.bankcode as bankcode,a.auto,a.particulars,a.chequenumber,a.chequedate,a.amount,a.entrynode, " & _
                                     " (select alphacode from users where code = a.operator) as opr, " & _
                                     " (select alphacode from users where code = a.supervisor) as spr,a.currencyCode,a.actype "
@@ -402,7 +402,7 @@ Partial Public Class clsReport5
                         ' Account types above 2 join on code alone; types 1 and 2 also need a
                         ' matching currency, since accounttype holds one row per currency for
                         ' them.
-                        tmpSumQry = tmpSumQry & ",accounts s,accounttype p,transactiontype t, trnclgdetails g  Where a.Acno = s.Acno And  ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and a.currencycode=p.currencycode))and a.AcType = p.Code And t.Code = a.Type  and a.auto = g.auto and a.trndate = g.trndate and a.branchcode = g.branchcode " & tmpStr1 & tmpStrClgBank
+                        tmpSumQry = tmpSumQry & ",accounts s,accounttype p,transactiontype t, trnclgdetails g  Where a.Acno = s.Acno and a.operator between " & Fromuser & " and " & touser & " And  ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and a.currencycode=p.currencycode))and a.AcType = p.Code And t.Code = a.Type  and a.auto = g.auto and a.trndate = g.trndate and a.branchcode = g.branchcode " & tmpStr1 & tmpStrClgBank
                     Else
                         tmpSumQry = tmpSumQry & ",accounts s,accounttype p,transactiontype t Where a.Acno = s.Acno and a.operator between " & Fromuser & " and " & touser & " And ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and a.currencycode=p.currencycode))and  a.AcType = p.Code And t.Code = a.Type " & tmpStr1 & tmpStrClgBank
                     End If
@@ -429,6 +429,13 @@ Partial Public Class clsReport5
                             tmpSumQry = tmpSumQry & " and a.VoucherTakenFrom = 195 "
                         ElseIf pDayEB = 2 Then
                             tmpSumQry = tmpSumQry & " and a.VoucherTakenFrom in (191,192 ) "
+                        End If
+                    End If
+                    If mClgTypeCond <> "" Then
+                        If BookingCreditNormal = 2 Then
+                            tmpSumQry = tmpSumQry & " and g.type in " & mClgTypeCond & " "
+                        Else
+                            tmpSumQry = tmpSumQry & " and a.clgtype in " & mClgTypeCond & " "
                         End If
                     End If
                     tmpSumQry = tmpSumQry & tmpJoin
