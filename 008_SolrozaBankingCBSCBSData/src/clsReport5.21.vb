@@ -390,14 +390,15 @@ Partial Public Class clsReport5
                 Else
                     StrSql1.Append(" ," & DeptStatus & " as DepartmentStatus," & DeptSelection & " as DepartmentSelection,0 as DeptCode,' ' as DeptName ")
                 End If
-                ' This summary does not join trnclgdetails, so its row set is not limited by
-                ' clearing detail the way the detail query is.
-                StrSql1.Append(" from " & strTmpTrn & " a, accounts am,accounttype p,transactiontype t  ")
+                ' Like the detail and the account summary, this summary joins trnclgdetails, so
+                ' it counts only entries that have a clearing detail.
+                StrSql1.Append(" from " & strTmpTrn & " a, accounts am,accounttype p,transactiontype t,trnclgdetails at  ")
                 If DeptStatus = 1 Then
                     StrSql1.Append(", branchdepartments BrnDept,users as U1 ")
                 End If
                 StrSql1.Append(" where am.actype = p.code and Upper(am.currencycode) = Upper(p.currencycode) and ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and  Upper(a.currencycode)=Upper(p.currencycode)))and " & _
                       " am.acno = a.acno and t.code = a.type and a.type<26 and a.type>0 " & _
+                      " and a.auto=at.auto and a.trndate=at.trndate and a.branchcode=at.branchcode " & _
                       " and a.operator between " & Fromuser & " and " & touser & "" & StrSql)
                 If TrnType = 1 Then
                     StrSql1.Append(" and  " & GetIsNullForSQL() & "(a.SystemGenerated,0) <>1 ")
@@ -417,7 +418,11 @@ Partial Public Class clsReport5
                         StrSql1.Append(" and BrnDept.Code =" & DeptVal & "")
                     End If
                 End If
-                StrSql1.Append(" group by t.name,a.CurrencyCode ")
+                If DeptStatus = 1 Then
+                    StrSql1.Append(" group by BrnDept.code,BrnDept.descr,t.name,a.CurrencyCode ")
+                Else
+                    StrSql1.Append(" group by t.name,a.CurrencyCode ")
+                End If
                 strSerial = ""
                 strTmpSummary = ""
                 strAcSummary = ""
