@@ -70,7 +70,7 @@ Partial Public Class DataCommon
                 ' Single quotes in the currency are doubled before it goes into the dynamic SQL
                 ' literal, and both sides are upper-cased so the match ignores case.
                 strSql.AppendLine("v_strCurr := ' and UPPER(CurrencyCode) = ''' || REPLACE(UPPER(p_pCurr), '''', '''''') || ''' '; ")
-                strSql.AppendLine("v_strCurrwithout := ' andUPPER(t.CurrencyCode) = ''' || REPLACE(UPPER(p_pCurr), '''', '''''') || ''' '; ")
+                strSql.AppendLine("v_strCurrwithout := ' and UPPER(t.CurrencyCode) = ''' || REPLACE(UPPER(p_pCurr), '''', '''''') || ''' '; ")
                 strSql.AppendLine("ELse")
                 strSql.AppendLine("v_strCurr := '';")
                 strSql.AppendLine("v_strCurrwithout := '';")
@@ -80,28 +80,28 @@ Partial Public Class DataCommon
                 strSql.AppendLine("u1.alphacode as supervisor,")
                 ' The work table name carries the terminal number, so each terminal builds and
                 ' reads its own table.
-                strSql.AppendLine("(Select * from (select entrytime from TmpTransferBatches ' || p_Terminal || ' d")
+                strSql.AppendLine("(Select * from (select entrytime from TmpTransferBatches' || p_Terminal || ' d")
                 strSql.AppendLine("where d.scrollid = t.scrollid and d.crdr in (3,6) and TrnDate = ''' || v_StrFTrnDate || '''' || v_strCurr || ') where rownum <2 ) entrytime, ")
                 strSql.AppendLine("(Select * from (select authorisationtime from TmpTransferBatches' || p_Terminal || ' d")
                 strSql.AppendLine("where d.scrollid = t.scrollid and d.crdr in (3,6) and authorisationtime is not null")
                 strSql.AppendLine("and TrnDate = ''' || v_StrFTrnDate || '''' || v_strCurr|| ' ) where Rownum < 2 )authorisationtime,t.entrynode from")
                 strSql.AppendLine("(select currencycode, scrollid, operator, supervisor, entrynode, sum(credits) as credits, sum(debits) as debits ")
-                strSql.AppendLine("from (select scrollid, currencycode, operator, supervisor, entrynode, sum(amount) as credits, cast(0 as money) as debits ")
+                strSql.AppendLine("from (select scrollid, currencycode, operator, supervisor, entrynode, sum(amount) as credits, cast(0 as number) as debits ")
                 strSql.AppendLine("from TmpTransferBatches' || p_Terminal ||")
                 strSql.AppendLine("' where status = 0 and authorised = 1 and type < 26 and transactioncode = ' || to_char(p_mbranchcode) || 'and crdr = 3")
                 strSql.AppendLine("and vouchertakenfrom not in (81, 13) and cashieroption not in (5,8,12,13) and nvl(systemgenerated,0) = 0 ")
                 strSql.AppendLine("and (acno not in (select hoaccountnumber from branchhoaccounts)) and CurrencyAmount>0and TrnDate = ''' || v_StrFTrnDate || ''' ")
                 strSql.AppendLine("' || v_strCurr|| ' group by currencycode, scrollid, operator, supervisor, entrynode';")
                 strSql.AppendLine(" else")
-                strSql.AppendLine(" v_strSql := 'Create Table TmpTransferBatches' || p_Terminal || '(entrynode int,authorisationtime DATE,entrytimeDATE,scrollidint,crdrint,currencycode varchar(200),operatorint,supervisorint,amountmoney,statusint,authorisedint,typeint,transactioncodeint,vouchertakenfromint,cashieroptionint,systemgeneratedint,acnoNumeric(15),CurrencyAmountmoney,TrnDateDATE)';")
+                strSql.AppendLine(" v_strSql := 'Create Table TmpTransferBatches' || p_Terminal || '(entrynode int,authorisationtime DATE,entrytime DATE,scrollid int,crdr int,currencycode varchar(200),operator int,supervisor int,amount number,status int,authorised int,type int,transactioncode int,vouchertakenfrom int,cashieroption int,systemgenerated int,acno Numeric(15),CurrencyAmount number,TrnDate DATE)';")
                 strSql.AppendLine(" execute immediate(v_strSql);")
-                strSql.AppendLine(" v_strTemp := 'Insert Into TmpTransferBatches' || p_Terminal || '(entrytime,scrollid,crdr,currencycode, operator, supervisor, amount, status,authorised,type,transactioncode,vouchertakenfrom,cashieroption,systemgenerated,acno,CurrencyAmount,TrnDate); ")
-                strSql.AppendLine("( selectentrytime,scrollid,crdr,currencycode, operator, supervisor, amount, status,authorised,type,transactioncode,vouchertakenfrom,cashieroption,systemgenerated,acno,CurrencyAmount,TrnDate from ' || p_sTableName || 'where TrnDate = ''' || v_StrFTrnDate || ''' ")
+                strSql.AppendLine(" v_strTemp := 'Insert Into TmpTransferBatches' || p_Terminal || '(entrytime,scrollid,crdr,currencycode, operator, supervisor, amount, status,authorised,type,transactioncode,vouchertakenfrom,cashieroption,systemgenerated,acno,CurrencyAmount,TrnDate) ")
+                strSql.AppendLine("( select entrytime,scrollid,crdr,currencycode, operator, supervisor, amount, status,authorised,type,transactioncode,vouchertakenfrom,cashieroption,systemgenerated,acno,CurrencyAmount,TrnDate from ' || p_sTableName || ' where TrnDate = ''' || v_StrFTrnDate || ''' ")
                 strSql.AppendLine("and NVL(status,0) = 0 and authorised = 1 and type < 26 and transactioncode = ' || to_char(p_mbranchcode) || 'and crdr in ( 3 ,6) ")
                 strSql.AppendLine("and vouchertakenfrom not in (81, 13) and cashieroption not in (5,8,12,13) and NVL(systemgenerated,0) = 0")
                 strSql.AppendLine("and (acno not in (select hoaccountnumber from branchhoaccounts)) and CurrencyAmount>0' || v_strCurr || ' ) '; ")
                 strSql.AppendLine("execute immediate(v_strTemp);")
-                strSql.AppendLine(" v_strSql := 'select scrollid, currencycode, operator, supervisor, entrynode,cast(0 as money) as credits, sum(amount) as debits ")
+                strSql.AppendLine(" v_strSql := 'select scrollid, currencycode, operator, supervisor, entrynode,cast(0 as number) as credits, sum(amount) as debits ")
                 strSql.AppendLine("from ' || p_sTableName || ' ")
                 strSql.AppendLine("where status = 0 and authorised = 1 and type < 26")
                 strSql.AppendLine("and transactioncode = ' || to_char(p_mbranchcode) || 'and crdr = 6 and vouchertakenfrom not in (81, 13) and cashieroption not in (5,8,12,13)")
@@ -121,7 +121,6 @@ Partial Public Class DataCommon
                 strSql.AppendLine(" v_err_code := SQLCODE;")
                 strSql.AppendLine(" v_err_msg := SUBSTR (SQLERRM, 1, 200);")
                 strSql.AppendLine(" RAISE_APPLICATION_ERROR (-20000, v_err_msg);")
-                strSql.AppendLine(" END;")
                 strSql.AppendLine("END;")
             Else
                 strSql.AppendLine(" Create PROCEDURE [dbo].[VSTL_TransferBatchSumm] ")
@@ -140,7 +139,6 @@ Partial Public Class DataCommon
                 strSql.AppendLine("	Declare @strTemp varchar(4000) ")
                 strSql.AppendLine("	Declare @strCurr	varchar(100) ")
                 strSql.AppendLine("	Declare @strCurrwithout	varchar(100) ")
-                strSql.AppendLine("	DECLARE  ")
                 strSql.AppendLine("	DECLARE @StrFTrnDate VARCHAR(10) ")
                 ' NOCOUNT suppresses row-count messages, so the caller sees only the summary
                 ' result set.
@@ -293,12 +291,12 @@ Partial Public Class DataCommon
     Protected Function getAcTypeWiseCharges() As Boolean
         Try
             ' A separate "assigned" flag is needed because False is a valid cached value. The flag
-            ' is set before the read, so a NULL or failed read leaves later calls returning False
-            ' until TestMode is 1.
+            ' is set after the read, so a failed read is tried again on the next call, while a
+            ' NULL leaves later calls returning False until TestMode is 1.
             If blnActypeWiseChgAssign = False OrElse (ConfigurationManager.AppSettings("TestMode") & "").Trim = "1" Then
-                blnActypeWiseChgAssign = True
                 Dim objActypeWiseChg As Object
                 objActypeWiseChg = ExecuteScalar("select ActypeWiseChg from bankparameters", True)
+                blnActypeWiseChgAssign = True
                 If Not IsDBNull(objActypeWiseChg) Then
                     If CShort(objActypeWiseChg) = 1 Then
                         blnActypeWiseChg = True
