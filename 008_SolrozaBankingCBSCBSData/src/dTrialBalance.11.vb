@@ -41,8 +41,8 @@ Partial Public Class dTrialBalance
             ' them. lngSrNo keeps counting from its current value and sets the print order.
             dtHead1 = OpenDataTable("Select * from " & strMainTable & " Order By SrNo", strMainTable, False)
             ' The group number is the account offset divided by 1000 and floored. The filter uses
-            ' the unfloored quotient, so offset 50000 is included but 50001 is not.
-            dtGroup = OpenDataTable("select distinct floor((acno-9999002000000)/1000) from " & strTableName & " where actype=2 and ((acno-9999002000000)/1000 )<=50", strTableName, False)
+            ' the floored quotient too, so every offset from 50000 to 50999 stays in group 50 here.
+            dtGroup = OpenDataTable("select distinct floor((acno-9999002000000)/1000) from " & strTableName & " where actype=2 and floor((acno-9999002000000)/1000 )<=50", strTableName, False)
 
             For Each dtRow As DataRow In dtGroup.Rows
 
