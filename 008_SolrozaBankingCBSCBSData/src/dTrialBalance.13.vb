@@ -85,11 +85,10 @@ Partial Public Class dTrialBalance
 
             ' The work table is opened empty so NewRow has its columns.
             dtIncome = OpenDataTable("Select * from " & strDumyTableName & " Order By srno", strDumyTableName, False)
-            ' The filter tests the unfloored quotient, so where the database divides without
-            ' truncating, an offset such as 50500 (50.5) passes and yields group 50. Only rows
-            ' with actype 2 are taken.
+            ' The filter tests the floored quotient, so an offset such as 50500 stays in group 50
+            ' on the expense side and is not taken here. Only rows with actype 2 are taken.
             dtIncomeFloor = OpenDataTable("select distinct floor((acno-9999002000000)/1000) from " & strTableName & " where actype=2 and" & _
-              " ((acno-9999002000000)/1000 )>50", strTableName, False)
+              " floor((acno-9999002000000)/1000 )>50", strTableName, False)
             For Each rInEach In dtIncomeFloor.Rows
                 mToAc = rInEach(0)
                 mGL = 0
