@@ -913,7 +913,7 @@ Public Class DataCommon
             If DBType = DataBaseTypeEnum.dbSQLServer Then
                 mCommand = New SqlClient.SqlCommand
                 Dim pSingleParam As SqlClient.SqlParameter
-                For i As Integer = 0 To UBound(params) - 1
+                For i As Integer = 0 To UBound(params)
                     pSingleParam = New SqlClient.SqlParameter(params(i, 0).ToString(), params(i, 3))
                     pSingleParam.Size = CInt(params(i, 2))
                     mCommand.Parameters().Add(pSingleParam)
@@ -921,7 +921,7 @@ Public Class DataCommon
             ElseIf DBType = DataBaseTypeEnum.dbDB2 Then ' Table in Database should be capital
                 mCommand = New OleDb.OleDbCommand
                 Dim pSingleParam As OleDb.OleDbParameter
-                For i As Integer = 0 To params.Length - 1
+                For i As Integer = 0 To UBound(params)
                     pSingleParam = New OleDb.OleDbParameter(params(i, 0).ToString(), params(i, 3))
                     pSingleParam.Size = CInt(params(i, 2))
                     mCommand.Parameters().Add(pSingleParam)
@@ -935,6 +935,7 @@ Public Class DataCommon
             cnOpen()
             mCommand.Connection = Conn
             Adapater = GetDataAdapter(mCommand)
+            Adapater.Fill(DT)
             RunStoredProcessDt = True
         Catch ex As Exception
             Throw (LANVOVEXError(ex, "RunSPReturnRS", "DataCommon"))
