@@ -157,6 +157,26 @@ Public Class InterestJobTests
         Assert.Equal(9.5D, CDec(Assert.Single(New bPLRRate().GetCurrentValidPLRList(#6/30/2025#).Select("plrno = " & code))("plrrate")))
     End Sub
 
+    <Fact>
+    Public Sub TheInterestDetailSavedThroughTheProcedureKeepsItsFromDate()
+        Client.Run(AddressOf DetailFromDateScenario)
+    End Sub
+
+    ' The interest detail an application saves through the client's procedure (as bIntApply does on
+    ' SQL Server) keeps the period's from-date, 1-Oct-2026, apart from its apply date, the quarter end;
+    ' saved again for the same account and date, it replaces the row.
+    Private Shared Sub DetailFromDateScenario()
+        Const acno As Double = 1019040999991
+        Dim db As New dIntCalc
+        Dim msg As String = ""
+        Assert.True(db.CreateIntdetailusUpdateStoredProc(msg), msg)
+        Assert.True(db.InsertIntApplDtl_FromIntApply_Through_SP(acno, LoanJobTests.Br, QuarterEnd, #10/1/2026#, QuarterEnd,
+            0D, 12.5D, 0D, 0D, 0D, 0D, 0D, 1S, 0S, 0S, 0D, 0D))
+        Dim dt As DataTable = Rows("select intfromdate, inttodate, intapplydate from intapplieddetails where acno = " & acno)
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal({#10/1/2026#, QuarterEnd, QuarterEnd}, {CDate(dt.Rows(0)("intfromdate")), CDate(dt.Rows(0)("inttodate")), CDate(dt.Rows(0)("intapplydate"))})
+    End Sub
+
     Private Const CcType As Short = 40
 
     ' The savings type's interest-paid head, set once.
