@@ -46,10 +46,9 @@ Partial Public Class dTrialBalance
             rsTrail = OpenDataTable("Select * from " & strMainTable & _
                                     " order by srno", strMainTable, False)
             ' Group numbers are the thousands block of the offset from 9999001000000. The filter
-            ' uses the unrounded quotient, so group 50 is listed only through an actype 1 row at
-            ' an offset of exactly 50000.
+            ' floors the quotient too, so every offset from 50000 to 50999 stays in group 50 here.
             rsAcHead = OpenDataTable("select distinct floor((acno-9999001000000)/1000) from " & strTableName & _
-                                     " where actype=1 and ((acno-9999001000000)/1000 )<=50", strTableName, False)
+                                     " where actype=1 and floor((acno-9999001000000)/1000 )<=50", strTableName, False)
             For Each rw In rsAcHead.Rows
                 GrandparentAcno = rw(0)
                 lngHeadOpeningBalance = 0
