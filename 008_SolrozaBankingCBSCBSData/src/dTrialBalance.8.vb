@@ -53,9 +53,9 @@ Partial Public Class dTrialBalance
             ' The table is loaded empty so that NewRow gets the report's schema.
             tblTemp = OpenDataTable("Select * From " & strDumyTableName & " Order By srno", strDumyTableName, False)
             ' The group number is the thousands part of the account's offset from 9999001000000.
-            ' For example, acno 9999001052317 gives group 52. Only actype 1 accounts whose offset
-            ' divided by 1000 exceeds 50 are taken.
-            tblNext = OpenDataTable("select distinct floor((acno-9999001000000)/1000) from " & strTableName & " where actype=1 and ((acno-9999001000000)/1000 )>50 ", strTableName, False)
+            ' For example, acno 9999001052317 gives group 52. Only actype 1 accounts whose group
+            ' exceeds 50 are taken.
+            tblNext = OpenDataTable("select distinct floor((acno-9999001000000)/1000) from " & strTableName & " where actype=1 and floor((acno-9999001000000)/1000 )>50 ", strTableName, False)
             For Each retGrouprow In tblNext.Rows
                 cr = retGrouprow(0)
                 GroupBalance = 0
