@@ -426,7 +426,7 @@ Partial Public Class dTrialBalance
             ' conversions and after CheckContraAccount, and before AdjustCurrency, so it negates
             ' converted values.
             strSQLCom = " update " & strTableName & " set rBal = rBal * -1 " & _
-                        " where  ((acno-9999001000000)/1000 )>50 "
+                        " where  floor((acno-9999001000000)/1000 )>50 "
 
             lngRows = ExecuteQuery(strSQLCom, False, 180)
 
