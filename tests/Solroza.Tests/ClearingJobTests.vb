@@ -275,18 +275,12 @@ Public Class ClearingJobTests
     ' The posting procedures (created by the client with the bank in day-end mode), the clearing GL
     ' head of city 1, branch 1001's presentation date and a checker; gives the checker's user code.
     Friend Shared Function Setup() As Integer
-        Dim bank As New bBankParameters
-        Assert.True(bank.GetRecord())
-        bank.SystemLock = 1
-        Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Try
-            Dim msg As String = ""
-            Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-        Finally
-            Assert.True(New bDayBegin().OpenBankSystemLock())
-        End Try
+        InDayEndMode(Sub()
+                         Dim msg As String = ""
+                         Dim db As New Solroza.Banking.CBS.CBSData.dDailytransactions
+                         Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+                         Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+                     End Sub)
         Dim head As New bGLPL
         If Not head.GetRecord(ClearingHead) Then
             Dim ac As New bAccounts With {.AcNo = ClearingHead, .BranchCode = 1001, .AcType = 1, .BaseType = 1, .CurrencyCode = "INR",

@@ -8,18 +8,26 @@ Friend Module ClientSetup
     ' The posting procedures the data layer creates, made with the bank in day-end mode (their
     ' creators refuse otherwise), then the bank is opened again.
     Public Sub CreatePostingProcedures()
+        InDayEndMode(Sub()
+                         Dim msg As String = ""
+                         Dim db As New dDailytransactions
+                         Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
+                         Assert.True(db.CreateDailyTransStoredProc(msg), msg)
+                         Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
+                         Assert.True(db.CreateCashierTransStoredProc(msg), msg)
+                         Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
+                     End Sub)
+    End Sub
+
+    ' Runs make with the bank in day-end mode (bBankParameters SystemLock = 1), as the data layer's
+    ' procedure makers need, and opens the bank again afterwards, also when make fails.
+    Public Sub InDayEndMode(ByVal make As Action)
         Dim bank As New bBankParameters
         Assert.True(bank.GetRecord())
         bank.SystemLock = 1
         Assert.True(bank.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Try
-            Dim msg As String = ""
-            Dim db As New dDailytransactions
-            Assert.True(db.CreateGetNextDailyAutoProc(msg), msg)
-            Assert.True(db.CreateDailyTransStoredProc(msg), msg)
-            Assert.True(db.CreateOfflineTransStoredProc(msg), msg)
-            Assert.True(db.CreateCashierTransStoredProc(msg), msg)
-            Assert.True(db.CreateGetNextCashierAutoProc(msg), msg)
+            make()
         Finally
             Assert.True(New bDayBegin().OpenBankSystemLock())
         End Try
