@@ -111,16 +111,6 @@ Public Class BrivoToTests
         Client.Run(AddressOf PostedScenario)
     End Sub
 
-    Private Class Db
-        Inherits DataCommon
-        Public Function Table(ByVal sql As String) As DataTable
-            Return OpenDataTable(sql, "RTGSNEFTInTrn")
-        End Function
-        Public Sub Save(ByVal dt As DataTable)
-            UpdateDataTable(dt)
-        End Sub
-    End Class
-
     ' The heads, the incoming GL in the currency, an SB and a loan account, and the file's two rows (as the
     ' missing import screen enters them: no class of the library writes RTGSNEFTInTrn).
     Private Shared Sub InwardFileScenario()
@@ -143,7 +133,7 @@ Public Class BrivoToTests
             .LoanMaturityDate = #12/14/2027#}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         sUtr = "UTR" & Now.ToString("HHmmssfff")
         Dim db As New Db
-        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0")
+        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0", "RTGSNEFTInTrn")
         For Each ac As Double In {dblSb, dblLoan}
             Dim r As DataRow = dt.NewRow()
             r("FileID") = FileID : r("FileBatchId") = "B" & FileID : r("TrnRefNo") = sUtr & If(ac = dblSb, "S", "L")
@@ -153,30 +143,30 @@ Public Class BrivoToTests
         Next
         db.Save(dt)
         ' The call posts every row of the file not yet posted (a run whose host never answered leaves its rows).
-        decFile = CDec(db.Table("SELECT SUM(Amount) AS Amount FROM RTGSNEFTInTrn WHERE VoucherPosted = 0 AND FileID = " & FileID).Rows(0)("Amount"))
+        decFile = CDec(db.Table("SELECT SUM(Amount) AS Amount FROM RTGSNEFTInTrn WHERE VoucherPosted = 0 AND FileID = " & FileID, "RTGSNEFTInTrn").Rows(0)("Amount"))
     End Sub
 
     ' The file's pair in the batch the call gave, its heads moved; each row flagged with its batch, and its two legs: Dr the
     ' account, Cr the pool head.
     Private Shared Sub PostedScenario()
-        Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo")
+        Dim pair As DataTable = New Db().Table("SELECT AcNo FROM DailyTransactions WHERE TDBatchNumber = " & CInt(Environment.GetEnvironmentVariable("BRIVOTO_BATCH")) & " AND Particulars = 'RTGS : Batch B" & FileID & "' ORDER BY AcNo", "RTGSNEFTInTrn")
         Assert.Equal({InHead, PoolHead}, pair.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).ToArray())
         ' The pair goes in passed and moves its heads: the inward head credited, the pool debited with the file's total
         ' (3000 for this run's rows; the rows' legs wait for their pass).
         Assert.True(decFile >= 3000D)
         Assert.Equal(decIn0 + decFile, Balance(InHead, True))
         Assert.Equal(decPool0 - decFile, Balance(PoolHead, True))
-        Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'")
+        Dim rows As DataTable = New Db().Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = " & FileID & " AND TrnRefNo LIKE '" & sUtr & "%'", "RTGSNEFTInTrn")
         Assert.Equal(2, rows.Rows.Count)
         For Each r As DataRow In rows.Rows
             Assert.Equal(1, CInt(r("VoucherPosted")))
-            Dim legs As DataTable = New Db().Table("SELECT AcNo, CrDr, Amount FROM DailyTransactions WHERE TDBatchNumber = " & r("TDBatchNumber") & " AND Particulars LIKE '%UTR " & r("TrnRefNo") & "'")
+            Dim legs As DataTable = New Db().Table("SELECT AcNo, CrDr, Amount FROM DailyTransactions WHERE TDBatchNumber = " & r("TDBatchNumber") & " AND Particulars LIKE '%UTR " & r("TrnRefNo") & "'", "RTGSNEFTInTrn")
             Assert.Equal(2, legs.Rows.Count)
             Assert.Equal(CDbl(r("UpdAcNo")), CDbl(legs.Select("AcNo <> " & PoolHead)(0)("AcNo")))
         Next
         ' The loan row goes as a loan voucher with its split (nothing due yet: charges, penal and interest 0,
         ' all 1500 to principal) in the voucher's special particulars.
-        Dim spl As DataTable = New Db().Table("SELECT d.VoucherType, t.MOFParticulars, t.MOFAmount FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblLoan)
+        Dim spl As DataTable = New Db().Table("SELECT d.VoucherType, t.MOFParticulars, t.MOFAmount FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblLoan, "RTGSNEFTInTrn")
         Assert.Equal(1, spl.Rows.Count)
         Assert.Equal(CInt(EnumClass.VoucherTypesEnum.Loan), CInt(spl.Rows(0)("VoucherType")))
         Assert.Equal({0D, 0D, 0D, 1500D}, CStr(spl.Rows(0)("MOFParticulars")).Split("|"c).Skip(5).Take(4).Select(Function(v) CDec(v)).ToArray())
@@ -241,7 +231,7 @@ Public Class BrivoToTests
             .InstallmentType = 1, .InstalmentAmount = 1500D, .FirstInstDate = #1/14/2027#, .NextInstDate = #1/14/2027#,
             .LoanMaturityDate = #12/14/2027#, .DueCharges = 600D, .DuePenal = 500D, .DueInterest = 700D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim db As New Db
-        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0")
+        Dim dt As DataTable = db.Table("SELECT * FROM RTGSNEFTInTrn WHERE FileID = 0", "RTGSNEFTInTrn")
         Dim r As DataRow = dt.NewRow()
         r("FileID") = SplitFileID : r("FileBatchId") = "B" & SplitFileID : r("TrnRefNo") = "UTR" & Now.ToString("HHmmssfff") & "L"
         r("Acno") = dblSplitLoan.ToString() : r("UpdAcNo") = dblSplitLoan : r("Name") = "RAVI MEHTA" : r("Amount") = 1500D
@@ -251,7 +241,7 @@ Public Class BrivoToTests
     End Sub
 
     Private Shared Sub SplitPostedScenario()
-        Dim spl As DataTable = New Db().Table("SELECT t.MOFParticulars FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblSplitLoan)
+        Dim spl As DataTable = New Db().Table("SELECT t.MOFParticulars FROM DailyTransactions d JOIN TrnSpl t ON t.TrnNo = d.Auto AND t.TrnDate = d.TrnDate AND t.BranchCode = d.BranchCode WHERE d.AcNo = " & dblSplitLoan, "RTGSNEFTInTrn")
         Assert.Equal(1, spl.Rows.Count)
         Assert.Equal({600D, 500D, 400D, 0D}, CStr(spl.Rows(0)("MOFParticulars")).Split("|"c).Skip(5).Take(4).Select(Function(v) CDec(v)).ToArray())
     End Sub

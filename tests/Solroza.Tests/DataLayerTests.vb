@@ -5,33 +5,6 @@ Imports Solroza.Banking.CBS.CBSData
 ' are reached as the data classes reach them, from a class that inherits it.
 Public Class DataLayerTests
 
-    Private Class Db
-        Inherits DataCommon
-        Public Function Table(ByVal sql As String) As DataTable
-            Return OpenDataTable(sql)
-        End Function
-        Public Function Scalar(ByVal sql As String) As Object
-            Return ExecuteScalar(sql)
-        End Function
-        Public Sub Execute(ByVal sql As String)
-            ExecuteQuery(sql)
-        End Sub
-        Public Sub Save(ByVal dt As DataTable)
-            UpdateDataTable(dt)
-        End Sub
-        Public Function GetTransaction(ByRef conn As Common.DbConnection) As Common.DbTransaction
-            Return GetTransactionObject(conn)
-        End Function
-        ' Runs the statement in a transaction of its own that is committed or rolled back.
-        Public Sub ExecuteInTransaction(ByVal sql As String, ByVal bCommit As Boolean)
-            Dim conn As Common.DbConnection = Nothing
-            Dim tr As Common.DbTransaction = GetTransactionObject(conn)
-            ExecuteQuery(sql, conn, tr)
-            If bCommit Then tr.Commit() Else tr.Rollback()
-            conn.Close()
-        End Sub
-    End Class
-
     <Fact>
     Public Sub TheBuilderInsertsUpdatesAndDeletesRows()
         Client.Run(AddressOf BuilderScenario)

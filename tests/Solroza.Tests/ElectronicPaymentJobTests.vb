@@ -47,13 +47,6 @@ Public Class ElectronicPaymentJobTests
     End Sub
 
 
-    Private Class Db
-        Inherits DataCommon
-        Public Function Table(ByVal sql As String) As DataTable
-            Return OpenDataTable(sql)
-        End Function
-    End Class
-
     ' The parameter screen loads the active row (if any) before it saves the new one.
     Private Shared Sub SaveParameters()
         OpenHead(OtherBankHead, "J14 RTGS OTHER BANK CUSTOMERS")
