@@ -169,9 +169,14 @@ Public Class PostingJobTests
         Assert.Equal(60D, CDec(legs.Rows(1)("amount")))
         Assert.Equal(CInt(legs.Rows(0)("scrollid")), CInt(legs.Rows(1)("scrollid")))
         ' The correction is rejected again, so no other test meets it waiting.
-        For Each leg As DataRow In legs.Rows
+        RejectAll(legs)
+    End Sub
+
+    ' Rejects each voucher of the rows (by its auto) at branch 1001 on the authorisation screen.
+    Private Shared Sub RejectAll(ByVal vouchers As DataTable)
+        For Each v As DataRow In vouchers.Rows
             Dim rejecter As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-            Assert.True(rejecter.RejectTrn(1001, CInt(leg("auto")), EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
+            Assert.True(rejecter.RejectTrn(1001, CInt(v("auto")), EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
         Next
     End Sub
 
@@ -192,10 +197,7 @@ Public Class PostingJobTests
         Assert.True(New uDailyTransactions().MakeEntryOFNormalAsciiData(1001, 1, 3, data))
         Dim posted As DataTable = Rows(Pending)
         Assert.Equal(before + 2, posted.Rows.Count)
-        For Each v As DataRow In posted.Rows
-            Dim rejecter As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
-            Assert.True(rejecter.RejectTrn(1001, CInt(v("auto")), EnumClass.DeleteSourceEnum.AuthorisationScreen), rejecter.ErrorStr)
-        Next
+        RejectAll(posted)
     End Sub
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
