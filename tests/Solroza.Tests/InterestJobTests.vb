@@ -164,7 +164,7 @@ Public Class InterestJobTests
 
     ' The interest detail an application saves through the client's procedure (as bIntApply does on
     ' SQL Server) keeps the period's from-date, 1-Oct-2026, apart from its apply date, the quarter end;
-    ' saved again for the same account and date, it replaces the row.
+    ' saved once, it is the account's one row.
     Private Shared Sub DetailFromDateScenario()
         Const acno As Double = 1019040999991
         Dim db As New dIntCalc
