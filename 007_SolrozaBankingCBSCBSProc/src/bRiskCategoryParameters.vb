@@ -432,40 +432,29 @@ Public Class bRiskCategoryParameters
                             Dim CrLRiskAmt As Decimal
 
                             ' Commercial banks use the stored amounts as absolute thresholds for
-                            ' every base type.
-                            If bytBankNature = BankNatureEnum.CommercialBank Then
+                            ' every base type; other banks do too, except for OD/CC/loan accounts.
+                            If bytBankNature <> BankNatureEnum.CommercialBank AndAlso rsAccount.Rows(0).Item("basetype") = BaseTypeEnum.OD_CC_LOAN Then
+                                Dim limitAmt As Decimal = 0
+                                Dim dLimit As New dLimitAccount
+                                limitAmt = dLimit.getAcTotalLimit(dblAcno, dtTrnDate, False)
+                                ' For these accounts the stored parameters act as
+                                ' multipliers of the account's total limit at the
+                                ' transaction date. Example: limit 500000 and
+                                ' DrHighRiskAmount 0.8 give a high threshold of 400000. A
+                                ' zero limit makes every threshold 0.
+                                DrHRiskAmt = limitAmt * bizRiskCategoryParameters.DrHighRiskAmount
+                                DrMRiskAmt = limitAmt * bizRiskCategoryParameters.DrMediumRiskAmount
+                                DrLRiskAmt = limitAmt * bizRiskCategoryParameters.DrLowRiskAmount
+                                CrHRiskAmt = limitAmt * bizRiskCategoryParameters.CrHighRiskAmount
+                                CrMRiskAmt = limitAmt * bizRiskCategoryParameters.CrMediumRiskAmount
+                                CrLRiskAmt = limitAmt * bizRiskCategoryParameters.CrLowRiskAmount
+                            Else
                                 DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
                                 DrMRiskAmt = bizRiskCategoryParameters.DrMediumRiskAmount
                                 DrLRiskAmt = bizRiskCategoryParameters.DrLowRiskAmount
                                 CrHRiskAmt = bizRiskCategoryParameters.CrHighRiskAmount
                                 CrMRiskAmt = bizRiskCategoryParameters.CrMediumRiskAmount
                                 CrLRiskAmt = bizRiskCategoryParameters.CrLowRiskAmount
-                            Else
-                                ' Base types not listed here use the stored amounts as they stand.
-                                Select Case rsAccount.Rows(0).Item("basetype")
-                                    Case BaseTypeEnum.OD_CC_LOAN
-                                        Dim limitAmt As Decimal = 0
-                                        Dim dLimit As New dLimitAccount
-                                        limitAmt = dLimit.getAcTotalLimit(dblAcno, dtTrnDate, False)
-                                        ' For these accounts the stored parameters act as
-                                        ' multipliers of the account's total limit at the
-                                        ' transaction date. Example: limit 500000 and
-                                        ' DrHighRiskAmount 0.8 give a high threshold of 400000. A
-                                        ' zero limit makes every threshold 0.
-                                        DrHRiskAmt = limitAmt * bizRiskCategoryParameters.DrHighRiskAmount
-                                        DrMRiskAmt = limitAmt * bizRiskCategoryParameters.DrMediumRiskAmount
-                                        DrLRiskAmt = limitAmt * bizRiskCategoryParameters.DrLowRiskAmount
-                                        CrHRiskAmt = limitAmt * bizRiskCategoryParameters.CrHighRiskAmount
-                                        CrMRiskAmt = limitAmt * bizRiskCategoryParameters.CrMediumRiskAmount
-                                        CrLRiskAmt = limitAmt * bizRiskCategoryParameters.CrLowRiskAmount
-                                    Case Else
-                                        DrHRiskAmt = bizRiskCategoryParameters.DrHighRiskAmount
-                                        DrMRiskAmt = bizRiskCategoryParameters.DrMediumRiskAmount
-                                        DrLRiskAmt = bizRiskCategoryParameters.DrLowRiskAmount
-                                        CrHRiskAmt = bizRiskCategoryParameters.CrHighRiskAmount
-                                        CrMRiskAmt = bizRiskCategoryParameters.CrMediumRiskAmount
-                                        CrLRiskAmt = bizRiskCategoryParameters.CrLowRiskAmount
-                                End Select
                             End If
 
                             If bytCrDr >= TranType.AccountDebited Then

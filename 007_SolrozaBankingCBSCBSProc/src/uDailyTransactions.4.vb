@@ -649,42 +649,31 @@ Partial Public Class uDailyTransactions
                                             lobjRiskHistory.EntryTime = Now
 
                                             ' Raldeza uses the parameter amounts as they stand
-                                            ' for every base type. Otherwise, Businessman and
-                                            ' SSI accounts use them as flat amounts. NRI
-                                            ' accounts scale them by the total limit on the
-                                            ' transaction date: a limit of 500,000 with a factor
-                                            ' of 0.8 gives 400,000. Any other base type uses
-                                            ' them as flat amounts too.
-                                            If _BankNature = BankNatureEnum.Raldeza_Bank Then
+                                            ' for every base type. Otherwise, NRI accounts scale
+                                            ' them by the total limit on the transaction date: a
+                                            ' limit of 500,000 with a factor of 0.8 gives
+                                            ' 400,000. Any other base type uses them as flat
+                                            ' amounts.
+                                            If _BankNature <> BankNatureEnum.Raldeza_Bank AndAlso rsAccount.Rows(0).Item("basetype") = BaseTypeEnum.NRIs Then
+                                                Dim LimitAmount As Decimal = 0
+                                                Dim ObjLimitAccount As New dLimitAccount()
+                                                LimitAmount = ObjLimitAccount.getAcTotalLimit(dblInterODAcNo, CDate(mvarTrnDate), False)
+
+                                                curHighRiskDebitAmt = LimitAmount * objRiskPara.DrHighRiskAmount
+                                                curMediumRiskDebitAmt = LimitAmount * objRiskPara.DrMediumRiskAmount
+                                                curLowRiskDebitAmt = LimitAmount * objRiskPara.DrLowRiskAmount
+
+
+                                                curHighRiskCreditAmt = LimitAmount * objRiskPara.CrHighRiskAmount
+                                                curMediumRiskCreditAmt = LimitAmount * objRiskPara.CrMediumRiskAmount
+                                                curLowRiskCreditAmt = LimitAmount * objRiskPara.CrLowRiskAmount
+                                            Else
                                                 curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
                                                 curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
                                                 curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount
                                                 curHighRiskCreditAmt = objRiskPara.CrHighRiskAmount
                                                 curMediumRiskCreditAmt = objRiskPara.CrMediumRiskAmount
                                                 curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
-                                            Else
-                                                Select Case rsAccount.Rows(0).Item("basetype")
-                                                    Case BaseTypeEnum.NRIs
-                                                        Dim LimitAmount As Decimal = 0
-                                                        Dim ObjLimitAccount As New dLimitAccount()
-                                                        LimitAmount = ObjLimitAccount.getAcTotalLimit(dblInterODAcNo, CDate(mvarTrnDate), False)
-
-                                                        curHighRiskDebitAmt = LimitAmount * objRiskPara.DrHighRiskAmount
-                                                        curMediumRiskDebitAmt = LimitAmount * objRiskPara.DrMediumRiskAmount
-                                                        curLowRiskDebitAmt = LimitAmount * objRiskPara.DrLowRiskAmount
-
-
-                                                        curHighRiskCreditAmt = LimitAmount * objRiskPara.CrHighRiskAmount
-                                                        curMediumRiskCreditAmt = LimitAmount * objRiskPara.CrMediumRiskAmount
-                                                        curLowRiskCreditAmt = LimitAmount * objRiskPara.CrLowRiskAmount
-                                                    Case Else
-                                                        curHighRiskDebitAmt = objRiskPara.DrHighRiskAmount
-                                                        curMediumRiskDebitAmt = objRiskPara.DrMediumRiskAmount
-                                                        curLowRiskDebitAmt = objRiskPara.DrLowRiskAmount
-                                                        curHighRiskCreditAmt = objRiskPara.CrHighRiskAmount
-                                                        curMediumRiskCreditAmt = objRiskPara.CrMediumRiskAmount
-                                                        curLowRiskCreditAmt = objRiskPara.CrLowRiskAmount
-                                                End Select
                                             End If
 
                                             If CrDr >= TransactionNatureEnum.Debit Then

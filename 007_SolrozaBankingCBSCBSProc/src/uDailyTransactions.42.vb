@@ -93,40 +93,30 @@ Partial Public Class uDailyTransactions
                                     dbrcate.EntryTime = Now
 
                                     ' Cooperative banks use the loaded amounts directly,
-                                    ' whatever the base type.
-                                    If _BankNature = BankNatureEnum.CoOperativeBank Then
+                                    ' whatever the base type; other banks do too, except
+                                    ' for cash credit accounts.
+                                    If _BankNature <> BankNatureEnum.CoOperativeBank AndAlso drTrn.Item("basetype") = BaseTypeEnum.CCAc Then
+                                        Dim mlimitamount As Decimal = 0
+                                        Dim dblimit As New dLimitAccount
+                                        mlimitamount = dblimit.getAcTotalLimit(mAcno, mvarTrnDate, False)
+
+                                        ' For cash credit accounts the parameters act as
+                                        ' multipliers of the account's total limit. Example:
+                                        ' a limit of 500,000 and a high-risk factor of 2
+                                        ' give a debit high threshold of 1,000,000.
+                                        drhigh = mlimitamount * RCP.DrHighRiskAmount
+                                        drmed = mlimitamount * RCP.DrMediumRiskAmount
+                                        drlow = mlimitamount * RCP.DrLowRiskAmount
+                                        crhigh = mlimitamount * RCP.CrHighRiskAmount
+                                        crmed = mlimitamount * RCP.CrMediumRiskAmount
+                                        crlow = mlimitamount * RCP.CrLowRiskAmount
+                                    Else
                                         drhigh = RCP.DrHighRiskAmount
                                         drmed = RCP.DrMediumRiskAmount
                                         drlow = RCP.DrLowRiskAmount
                                         crhigh = RCP.CrHighRiskAmount
                                         crmed = RCP.CrMediumRiskAmount
                                         crlow = RCP.CrLowRiskAmount
-                                    Else
-                                        Select Case drTrn.Item("basetype")
-                                            Case BaseTypeEnum.CCAc
-                                                Dim mlimitamount As Decimal = 0
-                                                Dim dblimit As New dLimitAccount
-                                                mlimitamount = dblimit.getAcTotalLimit(mAcno, mvarTrnDate, False)
-
-                                                ' For cash credit accounts the parameters act as
-                                                ' multipliers of the account's total limit. Example:
-                                                ' a limit of 500,000 and a high-risk factor of 2
-                                                ' give a debit high threshold of 1,000,000.
-                                                drhigh = mlimitamount * RCP.DrHighRiskAmount
-                                                drmed = mlimitamount * RCP.DrMediumRiskAmount
-                                                drlow = mlimitamount * RCP.DrLowRiskAmount
-                                                crhigh = mlimitamount * RCP.CrHighRiskAmount
-                                                crmed = mlimitamount * RCP.CrMediumRiskAmount
-                                                crlow = mlimitamount * RCP.CrLowRiskAmount
-
-                                            Case Else
-                                                drhigh = RCP.DrHighRiskAmount
-                                                drmed = RCP.DrMediumRiskAmount
-                                                drlow = RCP.DrLowRiskAmount
-                                                crhigh = RCP.CrHighRiskAmount
-                                                crmed = RCP.CrMediumRiskAmount
-                                                crlow = RCP.CrLowRiskAmount
-                                        End Select
                                     End If
 
                                     ' The debit and credit checks are separate Ifs rather than
