@@ -399,59 +399,57 @@ Partial Public Class uDailyTransactions
 
                 If UpdateMode = DataUpdateEnum.Update Then
 
-                    If TrnProcessType = TransProcessEnum.Supervisor Or TrnProcessType = TransProcessEnum.FrontDesk Or TrnProcessType = TransProcessEnum.RefNonAuthorisation Or TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
-                        If TrnProcessType = TransProcessEnum.Supervisor Then
-                            .RespondSupervisor = mSupervisor
-                            .IsAuthoInRefBranch = 1
+                    If TrnProcessType = TransProcessEnum.Supervisor Then
+                        .RespondSupervisor = mSupervisor
+                        .IsAuthoInRefBranch = 1
+                    End If
+                    If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
+                        .RespondAuto = 0
+                        .RespondDate = DBNull.Value
+                        .RespondSupervisor = 0
+                        .RespondOperator = 0
+                        .RespondRemark1 = ""
+                        .RespondRemark2 = ""
+                        .RespondRemark3 = ""
+                        .RespondRemark4 = ""
+                        .RespondRemark5 = ""
+                        If (.CrDr < 4) Then
+                            If (.CrDr = 1) Then .CrDr = 4
+                            If (.CrDr = 3) Then .CrDr = 6
+                            .Ind = 2
+                            If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
+                        Else
+                            If (.CrDr = 4) Then .CrDr = 1
+                            If (.CrDr = 6) Then .CrDr = 3
+                            .Ind = 1
+                            If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
                         End If
-                        If TrnProcessType = TransProcessEnum.RevokeAuthorisation Then
-                            .RespondAuto = 0
-                            .RespondDate = DBNull.Value
-                            .RespondSupervisor = 0
-                            .RespondOperator = 0
-                            .RespondRemark1 = ""
-                            .RespondRemark2 = ""
-                            .RespondRemark3 = ""
-                            .RespondRemark4 = ""
-                            .RespondRemark5 = ""
-                            If (.CrDr < 4) Then
-                                If (.CrDr = 1) Then .CrDr = 4
-                                If (.CrDr = 3) Then .CrDr = 6
-                                .Ind = 2
-                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
-                            Else
-                                If (.CrDr = 4) Then .CrDr = 1
-                                If (.CrDr = 6) Then .CrDr = 3
-                                .Ind = 1
-                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
-                            End If
-                            .Status = .Ind
-                            .TrnType = TrnType
-                        End If
+                        .Status = .Ind
+                        .TrnType = TrnType
+                    End If
 
-                        ' Non-authorisation in the reference branch clears every respond
-                        ' field and resets Ind and Status, so the record reads as never
-                        ' answered.
-                        If TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
-                            .IsAuthoInRefBranch = 0
-                            .RespondAuto = 0
-                            .RespondDate = DBNull.Value
-                            .RespondSupervisor = 0
-                            .RespondOperator = 0
-                            .RespondRemark1 = ""
-                            .RespondRemark2 = ""
-                            .RespondRemark3 = ""
-                            .RespondRemark4 = ""
-                            .RespondRemark5 = ""
-                            If (.CrDr < 4) Then
-                                .Ind = 2
-                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
-                            Else
-                                .Ind = 1
-                                If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
-                            End If
-                            .Status = .Ind
+                    ' Non-authorisation in the reference branch clears every respond
+                    ' field and resets Ind and Status, so the record reads as never
+                    ' answered.
+                    If TrnProcessType = TransProcessEnum.RefNonAuthorisation Then
+                        .IsAuthoInRefBranch = 0
+                        .RespondAuto = 0
+                        .RespondDate = DBNull.Value
+                        .RespondSupervisor = 0
+                        .RespondOperator = 0
+                        .RespondRemark1 = ""
+                        .RespondRemark2 = ""
+                        .RespondRemark3 = ""
+                        .RespondRemark4 = ""
+                        .RespondRemark5 = ""
+                        If (.CrDr < 4) Then
+                            .Ind = 2
+                            If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 1
+                        Else
+                            .Ind = 1
+                            If (mvarVoucherType = VoucherTypesEnum.InstrumentSales) Then .Ind = 2
                         End If
+                        .Status = .Ind
                     End If
                 End If
                 ' Instrument sales are likewise always written with Modify, so the record
