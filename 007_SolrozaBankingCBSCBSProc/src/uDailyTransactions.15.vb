@@ -86,10 +86,6 @@ Partial Public Class uDailyTransactions
                     If iCmExch = 1 Then
                         'if commission
                         'deduct the charges to be applied on Demand Draft
-                        CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
-                                                                           , 31, pPatNo, pSubPatNo, dblChargeAc, _
-                                                                           crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
-                                                                           False, False, 0, 0, "", "", 0, False, 0, 0)
                         ' Charge codes used here are 31 for DD commission, 175 for DD
                         ' exchange, 35 for pay order, 39 for MT or TT commission and 176 for
                         ' MT or TT exchange.
@@ -98,10 +94,6 @@ Partial Public Class uDailyTransactions
                         'if exchange
                         'get the charge of exchange to be applied
                         'deduct the charges to be applied on Demand Draft
-                        CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
-                                                                         , 175, pPatNo, pSubPatNo, dblChargeAc, _
-                                                                          crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
-                                                                          False, False, 0, 0, "", "", 0, False, 0, 0)
                         iCharge = 175
 
                     End If
@@ -109,32 +101,28 @@ Partial Public Class uDailyTransactions
                 ' the same charge.
                 Case 3
                     'deduct the charges to be applied on Pay Order
-                    CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
-                                                                        , 35, pPatNo, pSubPatNo, dblChargeAc, _
-                                                                        crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
-                                                                        False, False, 0, 0, "", "", 0, False, 0, 0)
                     iCharge = 35
                 Case 4, 20
                     If iCmExch = 1 Then
                         'if commission
                         'deduct the charges to be applied on Mail Transfer
-                        CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
-                                                                         , 39, pPatNo, pSubPatNo, dblChargeAc, _
-                                                                          crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
-                                                                          False, False, 0, 0, "", "", 0, False, 0, 0)
                         iCharge = 39
                     Else
                         'if exchange
                         'get the charge of exchange to be applied
                         'deduct the charges to be applied on Mail Transfer
-                        CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
-                                                                         , 176, pPatNo, pSubPatNo, dblChargeAc, _
-                                                                          crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
-                                                                          False, False, 0, 0, "", "", 0, False, 0, 0)
                         iCharge = 176
                     End If
 
             End Select
+            ' iCharge stays 0 for a DD whose iCmExch is neither 1 nor 2 and for any other
+            ' voucher type; no charge lookup runs for those.
+            If iCharge <> 0 Then
+                CommWithdrawCharge = objRunTimeCharge.GetRunTimeChgForPatternSubPattern(dblAcNo _
+                                                                   , iCharge, pPatNo, pSubPatNo, dblChargeAc, _
+                                                                   crTrnAmt, crTrnAmt, ochgDailyTr.BranchCode, _
+                                                                   False, False, 0, 0, "", "", 0, False, 0, 0)
+            End If
             ' A zero charge account stops the voucher before anything is inserted. This also
             ' covers a DD whose iCmExch is neither 1 nor 2, since no charge lookup runs for
             ' it.
