@@ -520,11 +520,9 @@ Partial Public Class uDailyTransactions
                 ElseIf IsDBNull(.PeriodTo) Then
                     ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0332") & "|"
                     IsValidLocker = False
-                ElseIf Not IsDBNull(.PeriodTo) Then
-                    If Trim(.PeriodTo) = "" Then
-                        ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0332") & "|"
-                        IsValidLocker = False
-                    End If
+                ElseIf Trim(.PeriodTo) = "" Then
+                    ErrorStr = ErrorStr + GetBusinessMessage(BusinessResource.TransResource, "Trn0332") & "|"
+                    IsValidLocker = False
                 End If
                 locker = New bLocker
                 ' The locker must be occupied in this branch.
