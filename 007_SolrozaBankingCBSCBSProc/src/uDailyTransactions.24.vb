@@ -127,7 +127,6 @@ LastLine:
             ' Every failed check adds its message followed by "|", so one call can report
             ' several reasons. The base-type and not-found messages replace what ErrorStr held
             ' instead of appending.
-            IsValidNewLoanReversalAc = True
             blnValid = True
             If (Accounts Is Nothing) Then
                 Accounts = New bAccounts
@@ -182,7 +181,7 @@ LastLine:
             IsValidNewLoanReversalAc = blnValid
             objCust = Nothing
         Catch ex As Exception
-            IsValidNewLoanReversalAc = False
+            ' An exception returns False, the function's default value.
 
         End Try
     End Function
