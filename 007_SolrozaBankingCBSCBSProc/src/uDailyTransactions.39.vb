@@ -66,7 +66,6 @@ Partial Public Class uDailyTransactions
         Dim lngNewAmount As Decimal
         Dim lngNewInstAmt As Decimal
         Dim iNI As Integer
-        Dim DaysInMonth As Integer
         Dim mD As Integer
         Dim mDate As DateTime
         Dim mTmp As Object
@@ -163,11 +162,9 @@ Partial Public Class uDailyTransactions
                 Else
                     mDate = mTmp
                 End If
-                DaysInMonth = DateTime.DaysInMonth(mDate.Year, mDate.Month)
                 ' Clamp a day the target month lacks: 31 in a 30-day month becomes 30; 31 in a
-                ' 28-day month becomes 28 (DaysInMonth).
-                If mD > DaysInMonth Then mD = DaysInMonth
-                mDate = New Date(mDate.Year, mDate.Month, mD)
+                ' 28-day month becomes 28.
+                mDate = DayOfMonthOrLast(mDate.Year, mDate.Month, mD)
 
                 .FirstInstDate = mDate
                 ' Next instalment is one calendar month after the first, whatever
