@@ -17,7 +17,6 @@ Partial Public Class uDailyTransactions
         Dim objTrnLoanDetails As New bTrnLoanDetails
 
         Dim lDue, lDeposit As Decimal
-        Dim bAcctsRecordfound As Boolean
         Dim objDisbSchd As New bDisbursementSchedule
         Dim rsTrnDeletion As DataTable
         Dim drTrnDeletion As DataRow
@@ -310,14 +309,14 @@ Partial Public Class uDailyTransactions
                                     ' cleared to a database null.
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
                                     If Not SaveLoanDetails() Then Exit Function
-                                    bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount + mSerChgAmt)
+                                    ReverseDisbEffectsInSchd(AcNo, Amount + mSerChgAmt)
                                 End With
                             Else
                                 With Accounts.LoanDetails
                                     .Principle = .Principle - Amount
                                     If .Principle = 0 Then .LastDisbDate = DBNull.Value
                                     If Not SaveLoanDetails() Then Exit Function
-                                    bAcctsRecordfound = ReverseDisbEffectsInSchd(AcNo, Amount)
+                                    ReverseDisbEffectsInSchd(AcNo, Amount)
                                 End With
 
 
@@ -330,7 +329,7 @@ Partial Public Class uDailyTransactions
                             With Accounts.LoanDetails
                                 .Principle = .Principle + Amount
                                 If Not SaveLoanDetails() Then Exit Function
-                                bAcctsRecordfound = UpdateDisbursementSchedule()
+                                UpdateDisbursementSchedule()
                             End With
                         End If
 
