@@ -345,7 +345,6 @@ ErrPart:
             AuthorisationNode = Me.AuthorisationNode
 
             arrAutho = Split(vTransList, "|")
-            PassTrnGlobally = False 'in the case that vTransList shld be an empty string
             OptVal = True
             For ctr = 0 To UBound(arrAutho) - 1
                 arrDetails = Split(arrAutho(ctr), "^")
