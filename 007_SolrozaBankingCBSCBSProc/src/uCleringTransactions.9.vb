@@ -536,7 +536,7 @@ Partial Public Class uCleringTransactions
     ''' </summary>
     Function PassTrnGlobally(ByVal OptionForAutho As EnumClass.TransactionPassRejectEnum, ByVal vTransList As Object) As Boolean
 
-        Dim reBool As Boolean, allOk As Boolean = True
+        Dim reBool As Boolean
         Dim i As Integer, UserID As Integer, AuthorizationNode As Integer, TransAuto As Integer, TrnBranchCode As Integer
         Dim tmpArr As Object, arrTrans As Object, vrTrfDate As Object
 
@@ -549,7 +549,7 @@ Partial Public Class uCleringTransactions
             ' whose conversion to Integer throws.
             tmpArr = Split(vTransList, "|")
             reBool = False
-            PassTrnGlobally = False
+            PassTrnGlobally = True
             For i = 0 To UBound(tmpArr)
                 arrTrans = Split(tmpArr(i), "^")
                 TransAuto = arrTrans(0)
@@ -571,7 +571,7 @@ Partial Public Class uCleringTransactions
                 ' A failure is reported, and processing moves on to the next item. The function
                 ' returns False once the loop finishes if any item failed.
                 If reBool = False Then
-                    allOk = False
+                    PassTrnGlobally = False
                     strEventMsg = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.CommonResource2, "Msg0297"), TrnBranchCode) & "|"
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
@@ -586,8 +586,6 @@ Partial Public Class uCleringTransactions
                     RaiseEvent PostCreditEvent(strEventMsg)
                 End If
             Next i
-
-            PassTrnGlobally = allOk
         Catch ex As Exception
             Throw LANVOVEXError(ex, "PassTrnGlobally", g_modName)
         End Try
