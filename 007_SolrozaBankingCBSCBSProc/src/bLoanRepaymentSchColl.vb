@@ -165,7 +165,7 @@ Public Class bLoanRepaymentSchColl
         Try
             ' A delete request returns at once and records no change history.
             If UpdateMode = DataUpdateEnum.Delete Then
-                GoTo Save_Exit
+                Return True
             End If
 
             pTableName = "LoanRepaymentsSchedule"
@@ -199,14 +199,12 @@ Public Class bLoanRepaymentSchColl
                                                         AccountOpeningProcessEnum.Other, Nothing)
                             ' Leaves after the first entry that gets a history row, so later
                             ' entries are not checked.
-                            GoTo Save_Exit
+                            Return True
                         End If
                     End If
                 Next
             End With
-
-Save_Exit:
-            Save = True
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Save", g_modName)
         End Try
