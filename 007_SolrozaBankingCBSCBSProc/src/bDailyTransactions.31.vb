@@ -193,14 +193,9 @@ Partial Public Class bDailyTransactions
                         ' Only whole instalments are taken off. An amount of 2,500 against an
                         ' instalment of 1,000 removes 2.
                         .PaidInstalment = .PaidInstalment - Int(Amount / .InstalmentAmount)
-                        blnRet = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
                         ' If the account update fails, the repayment and disbursement schedules
                         ' are left as they are.
-                        If Not blnRet Then
-                           DeleteLoanTransaction = False
-                           ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0417")
-                           GoTo CleanUp
-                        End If
+                        If Not SaveLoanDetails() Then GoTo CleanUp
                         .UnMarkPaidDateInRepaySchd(AcNo, Amount, .InstalmentAmount)
                         objDisbSchd.ReverseUsedAmtInSchd(CLng(AcNo), CDate(TrnDate), Amount)
                      End If
@@ -211,12 +206,7 @@ Partial Public Class bDailyTransactions
                         If .Principle = 0 Then
                            .LastDisbDate = DBNull.Value
                         End If
-                        blnRet = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
-                        If Not blnRet Then
-                           DeleteLoanTransaction = False
-                           ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0417")
-                           GoTo CleanUp
-                        End If
+                        If Not SaveLoanDetails() Then GoTo CleanUp
                         blnRet = CBool(ReverseDisbEffectsInSchd(CLng(AcNo), Amount))
                      End If
                   End With
@@ -239,6 +229,13 @@ CleanUp:
       Catch ex As Exception
          Throw basGen.LANVOVEXError(ex, "DeleteLoanTransaction", g_modName)
       End Try
+   End Function
+
+   ' Saves the loan details; on failure sets ErrorStr to Trn0417 and returns False.
+   Private Function SaveLoanDetails() As Boolean
+      If myAccount.LoanDetails.InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update) Then Return True
+      ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0417")
+      Return False
    End Function
 
    Private Function DeleteRDTransactions() As Boolean
@@ -265,9 +262,8 @@ CleanUp:
                      DeleteRDTransactions = False
                      ErrorStr += GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0419")
                   End If
-                  If intPendingCount = 0 And intAuthCount = 0 Then
-                     .Status = 9
-                  End If
+                  If intPendingCount > 0 Or intAuthCount > 0 Then Exit Function
+                  .Status = 9
                ElseIf VoucherType = Enums.EnumClass.VoucherTypesEnum.RDInstallment Then
                   .DepositAmount = .DepositAmount - Amount
                   ' Whole instalments are removed here. 1,500 against an instalment of 500
@@ -282,9 +278,8 @@ CleanUp:
                      End If
                   End If
                End If
-               ' When no pending or authorised records refused it, the deposit master is saved
-               ' and its result becomes the return value.
-               If intPendingCount = 0 And intAuthCount = 0 Then DeleteRDTransactions = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
+               ' The deposit master is saved and its result becomes the return value.
+               DeleteRDTransactions = .InsertUpdateRecord(Enums.EnumClass.DataUpdateEnum.Update)
             End With
          Else
             DeleteRDTransactions = False
