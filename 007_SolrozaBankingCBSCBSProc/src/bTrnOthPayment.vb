@@ -415,7 +415,6 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
    Private Function PostAcEntryforTDSGovPay(ByVal pIsPayByBCPO As Boolean) As Boolean
       Dim ObjTDSPay As dTDSMaster
       Dim oDt As DataTable
-      Dim i As Integer
       Dim mTrnScrollID As Integer
       Dim ObjAType As bAccountType
 
@@ -438,14 +437,12 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
                ' When IsValid is False nothing is posted here and the function returns False
                ' before the adjust entry.
                If .IsValid AndAlso .InsertUpdateRecord(DataUpdateEnum.Insert) Then
-                  i = .TrnAuto
                   ' Keeps the transaction number of the credit entry so that InsUpdPayToGov can
                   ' pass it to InsUpdForGov.
                   Me.DailyAuto = .TrnAuto
                   mTrnScrollID = .ScrollID
                Else
-                  PostAcEntryforTDSGovPay = False
-                  GoTo ExitFunction
+                  Return False
                End If
             End With
          End If
@@ -453,8 +450,7 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
          ' path the credit entry has already been posted by this point.
          oDt = ObjTDSPay.GetTDSAcList(False)
          If oDt.Rows.Count = 0 Then
-            PostAcEntryforTDSGovPay = False
-            GoTo ExitFunction
+            Return False
          End If
 
          ' The same DailyTrans instance is reused, so anything the caller set on it beforehand
@@ -501,8 +497,6 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
          ObjTDSPay = Nothing
          ObjAType = Nothing
       End Try
-' The GoTo jumps out of the Try, and the Finally block still runs before control reaches here.
-ExitFunction:
    End Function
    ''' <summary>
    ''' PaymentMode 2 takes the BCPO path. Posting runs before InsUpdForGov because the BCPO posting
