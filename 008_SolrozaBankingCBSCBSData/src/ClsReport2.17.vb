@@ -88,37 +88,22 @@ Partial Public Class ClsReport2
             For I1 = 1 To 15 Step 1
                 a = ""
                 sdates = ""
-                If I1 < 15 Then
-                    If Not mLimitDueDates(I1) Is Nothing Then
-                        If I1 = 1 Then
-                            a = mLimitDueDates(I1).ToString
-                        Else
-                            If Not IsNothing(mLimitDueDates(I1)) Then
-                                ' Starting the day after the previous cut-off keeps bands from
-                                ' overlapping. BETWEEN is inclusive, so a due row falls in at
-                                ' most one band.
-                                Dim ddd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
-                                a = ddd.ToString
-                            End If
-                            If Not IsNothing(mLimitDueDates(I1)) Then
-                                sdates = mLimitDueDates(I1).ToString
-                            End If
-
-                            If Not a Is Nothing And sdates Is Nothing And I1 <> 1 Then Exit For
-                        End If
-                    ElseIf mLimitDueDates(I1 - 1) Is Nothing Then
-                        Exit For
+                If I1 < 15 AndAlso Not mLimitDueDates(I1) Is Nothing Then
+                    If I1 = 1 Then
+                        a = mLimitDueDates(I1).ToString
                     Else
-                        Dim dd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
-                        a = dd.ToString
+                        ' Starting the day after the previous cut-off keeps bands from
+                        ' overlapping. BETWEEN is inclusive, so a due row falls in at
+                        ' most one band.
+                        Dim ddd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
+                        a = ddd.ToString
+                        sdates = mLimitDueDates(I1).ToString
                     End If
+                ElseIf mLimitDueDates(I1 - 1) Is Nothing Then
+                    Exit For
                 Else
-                    If mLimitDueDates(I1 - 1) Is Nothing Then
-                        Exit For
-                    Else
-                        Dim dd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
-                        a = dd.ToString
-                    End If
+                    Dim dd As Date = DateAdd(DateInterval.Day, 1, CDate(mLimitDueDates(I1 - 1)))
+                    a = dd.ToString
                 End If
                 ' The account range is inclusive on both ends. A null status counts as 0, so only
                 ' status 9 is excluded. Currency codes are matched without regard to case.
