@@ -344,29 +344,20 @@ Partial Public Class ClsReport2
                 lBal = curOpBal
                 ' The closing balance is worked out in a first pass so that every detail row can
                 ' carry the same CloseBal. Example: opening 1000, a credit of 200 and a debit of
-                ' 50 give 1150. A ttype 26 credit counts only when intBaseType is 6. A debit with
-                ' ttype 26 or voucher type 1012 counts only when intBaseType is 6, or intBaseType
-                ' is 4 or 5 with bankNature 14.
-                ' Changing these rules here without changing the second loop makes the closing
-                ' figure disagree with the last running balance.
+                ' 50 give 1150. Which amounts count is decided by AmountMovesBalance, the rule
+                ' the second loop uses too, so the closing figure agrees with the last running
+                ' balance.
                 For k = 0 To dtParty.Rows.Count - 1
                     intTrType = IIf(IsDBNull(dtParty.Rows(k)("ttype")), 0, dtParty.Rows(k)("ttype"))
                     ' Rows with a type code below 4 are credits and all others are debits, the
                     ' same split used for the per-row balance below.
                     If dtParty.Rows(k)(5) < 4 Then
-                        If intTrType = 26 Then
-                            If intBaseType = 6 Then
-                                lBal += Val(dtParty.Rows(k)(6))
-                            End If
-                        Else
+                        If AmountMovesBalance(True, intTrType, 0, intBaseType, bankNature) Then
                             lBal += Val(dtParty.Rows(k)(6))
                         End If
                     Else
-                        If intTrType = 26 OrElse Val(dtParty.Rows(k)("vouchertype") & "") = 1012 Then
-                            If intBaseType = 6 OrElse ((intBaseType = 5 OrElse intBaseType = 4) AndAlso bankNature = 14) Then
-                                lBal -= Val(dtParty.Rows(k)(6))
-                            End If
-                        Else
+                        ' This pass reads vouchertype only for a debit whose ttype is not 26.
+                        If AmountMovesBalance(False, intTrType, If(intTrType = 26, 0, Val(dtParty.Rows(k)("vouchertype") & "")), intBaseType, bankNature) Then
                             lBal -= Val(dtParty.Rows(k)(6))
                         End If
                     End If
@@ -442,11 +433,7 @@ Partial Public Class ClsReport2
                     ' credit of 100 shows 600, then a debit of 30 shows 570. A ttype 26 credit is
                     ' listed in the Credit column whether or not it moves the balance.
                     If dtParty.Rows(j)(5) < 4 Then   ' for cash credit
-                        If intTrType = 26 Then
-                            If intBaseType = 6 Then
-                                dblTotalBal += Val(dtParty.Rows(j)(6))
-                            End If
-                        Else
+                        If AmountMovesBalance(True, intTrType, 0, intBaseType, bankNature) Then
                             dblTotalBal += Val(dtParty.Rows(j)(6))
                         End If
                         dr("Credit") = Val(dtParty.Rows(j)(6))
@@ -458,12 +445,8 @@ Partial Public Class ClsReport2
                         ' column. It reduces the running balance only when intBaseType is 6, or
                         ' intBaseType is 4 or 5 with bankNature 14. Every other debit always
                         ' reduces it.
-                        If Not intTrType = 26 And Not Val(dtParty.Rows(j)("vouchertype") & "") = 1012 Then
+                        If AmountMovesBalance(False, intTrType, Val(dtParty.Rows(j)("vouchertype") & ""), intBaseType, bankNature) Then
                             dblTotalBal -= Val(dtParty.Rows(j)(6))
-                        Else
-                            If intBaseType = 6 OrElse ((intBaseType = 5 OrElse intBaseType = 4) AndAlso bankNature = 14) Then
-                                dblTotalBal -= Val(dtParty.Rows(j)(6))
-                            End If
                         End If
                         dr("Debit") = Val(dtParty.Rows(j)(6))
                         dr("Credit") = 0
@@ -1299,6 +1282,18 @@ Partial Public Class ClsReport2
             barcodeAcNoBal = Nothing
             barcodeFromTo = Nothing
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Whether a statement line's amount moves the balance in GetSinglePartyStatment; both the
+    ''' closing-balance pass and the running-balance pass ask it. A ttype 26 credit counts only
+    ''' when intBaseType is 6. A debit with ttype 26 or voucher type 1012 counts only when
+    ''' intBaseType is 6, or intBaseType is 4 or 5 with bankNature 14. Every other amount counts.
+    ''' </summary>
+    Private Shared Function AmountMovesBalance(ByVal isCredit As Boolean, ByVal intTrType As Short, ByVal voucherType As Double, ByVal intBaseType As Integer, ByVal bankNature As Byte) As Boolean
+        If isCredit Then Return intTrType <> 26 OrElse intBaseType = 6
+        If intTrType <> 26 AndAlso voucherType <> 1012 Then Return True
+        Return intBaseType = 6 OrElse ((intBaseType = 5 OrElse intBaseType = 4) AndAlso bankNature = 14)
     End Function
 #End Region
 
