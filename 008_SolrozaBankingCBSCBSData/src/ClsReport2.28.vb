@@ -966,176 +966,168 @@ Partial Public Class ClsReport2
                 End If
 
             ElseIf mintExceptionRep = 31 Then
-                Try
-                    If myExReport.GetReport(10114, 1) Then
-                        ' StrAcType is concatenated into the IN list of the query below, so it
-                        ' passes through GetNumericCodeList first. A non-numeric segment raises
-                        ' ArgumentException here, before any SQL text is built.
-                        Dim mAcTypeList As String = GetNumericCodeList(StrAcType)
+                If myExReport.GetReport(10114, 1) Then
+                    ' StrAcType is concatenated into the IN list of the query below, so it
+                    ' passes through GetNumericCodeList first. A non-numeric segment raises
+                    ' ArgumentException here, before any SQL text is built.
+                    Dim mAcTypeList As String = GetNumericCodeList(StrAcType)
 
-                        If mvrReportFor = mvrWorkingDate Then
-                            mTableName = "dailytransactions"
+                    If mvrReportFor = mvrWorkingDate Then
+                        mTableName = "dailytransactions"
 
-                            ' Working-date query. It returns one row per live branch and account
-                            ' type of base type 6 in the code list. OpBalance sums Depositamount
-                            ' of deposits dated before the report date; status 3 rows count only
-                            ' if renewed before that date, and status 9 rows only if closed on or
-                            ' after it. Debit takes crdr above 3 and Credit takes crdr below 4, so
-                            ' each crdr value lands in exactly one column. Type 21 and types 26
-                            ' and up are left out, as are unauthorised or non-zero-status
-                            ' transactions. Unlike the month-table query, these sums read
-                            ' dailytransactions with no trndate filter.
-                            l_SQLString = " select at.BranchCode,t.code,t.alphacode, " & _
-                                           " " & GetIsNullForSQL() & "(sum(f.ClosingBalance),0) as OpBalance, " & _
-                                           "" & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 and type<>21 and authorised" & _
-                                           " =1 and " & GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
-                                           " " & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 " & _
-                                           " and type<>21 and authorised =1 and  " & GetIsNullForSQL() & _
-                                           "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
-                                           " from  accounttype t, AccountTypeBranchParameters at   left outer join " & _
-                                           " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance  from depositmaster" & _
-                                           " where (depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
-                                           "' or renewaldate < '" & GetDateStringForSQL(mvrReportFor) & _
-                                           "') and dateofdeposit < '" & GetDateStringForSQL(mvrReportFor) & "' " & _
-                                           " and (" & GetIsNullForSQL() & "(Status,0) <>  3 or  " & GetIsNullForSQL() & _
-                                           "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & _
-                                           "') " & " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
-                                           "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
-                                           "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
-                                           " where(t.basetype = 6) and t.code in (" & mAcTypeList & ") and at.Code=t.Code and at.BranchCode between  " & _
-                                           mBranchCode & " and  " & mToBrCode & _
-                                           "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
+                        ' Working-date query. It returns one row per live branch and account
+                        ' type of base type 6 in the code list. OpBalance sums Depositamount
+                        ' of deposits dated before the report date; status 3 rows count only
+                        ' if renewed before that date, and status 9 rows only if closed on or
+                        ' after it. Debit takes crdr above 3 and Credit takes crdr below 4, so
+                        ' each crdr value lands in exactly one column. Type 21 and types 26
+                        ' and up are left out, as are unauthorised or non-zero-status
+                        ' transactions. Unlike the month-table query, these sums read
+                        ' dailytransactions with no trndate filter.
+                        l_SQLString = " select at.BranchCode,t.code,t.alphacode, " & _
+                                       " " & GetIsNullForSQL() & "(sum(f.ClosingBalance),0) as OpBalance, " & _
+                                       "" & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 and type<>21 and authorised" & _
+                                       " =1 and " & GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
+                                       " " & GetIsNullForSQL() & "((select  sum(amount) from dailytransactions where type<26 " & _
+                                       " and type<>21 and authorised =1 and  " & GetIsNullForSQL() & _
+                                       "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
+                                       " from  accounttype t, AccountTypeBranchParameters at   left outer join " & _
+                                       " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance  from depositmaster" & _
+                                       " where (depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
+                                       "' or renewaldate < '" & GetDateStringForSQL(mvrReportFor) & _
+                                       "') and dateofdeposit < '" & GetDateStringForSQL(mvrReportFor) & "' " & _
+                                       " and (" & GetIsNullForSQL() & "(Status,0) <>  3 or  " & GetIsNullForSQL() & _
+                                       "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & _
+                                       "') " & " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
+                                       "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
+                                       "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
+                                       " where(t.basetype = 6) and t.code in (" & mAcTypeList & ") and at.Code=t.Code and at.BranchCode between  " & _
+                                       mBranchCode & " and  " & mToBrCode & _
+                                       "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
 
-                            ' OpenDataTable runs the text as built. The only values spliced in are
-                            ' the checked code list, the two integer branch codes and dates
-                            ' formatted by GetDateStringForSQL.
-                            mOpendep = OpenDataTable(l_SQLString)
+                        ' OpenDataTable runs the text as built. The only values spliced in are
+                        ' the checked code list, the two integer branch codes and dates
+                        ' formatted by GetDateStringForSQL.
+                        mOpendep = OpenDataTable(l_SQLString)
 
-                        Else
-                            mTableName = GetTrnMonthTableName(mvrReportFor)
+                    Else
+                        mTableName = GetTrnMonthTableName(mvrReportFor)
 
-                            ' Month-table query with the same shape as the one above. Here the
-                            ' Debit and Credit sums are limited to trndate equal to the report
-                            ' date. The deposit-date test pairs depositdate with rows not in
-                            ' status 3, and renewaldate with status 3 rows.
-                            l_SQLString = " select at.BranchCode,t.code,t.alphacode, " & _
-                                        " " & GetIsNullForSQL() & "(sum(f.ClosingBalance),0) as OpBalance," & _
-                                        " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
-                                        "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
-                                        "' and type<26 and type<>21 and authorised =1 and " & _
-                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
-                                        " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
-                                        "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
-                                        "' and type<26  and type<>21 and authorised =1 and  " & _
-                                        GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
-                                        " from  accounttype t, AccountTypeBranchParameters at  " & _
-                                        " left outer join " & _
-                                        " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance " & _
-                                        " from depositmaster where ((depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
-                                        "' and " & GetIsNullForSQL() & "(status,0)<> 3) or (renewaldate < '" & _
-                                        GetDateStringForSQL(mvrReportFor) & "' and " & GetIsNullForSQL() & _
-                                        "(status,0) = 3)) and dateofdeposit < '" & _
-                                        GetDateStringForSQL(mvrReportFor) & "' " & _
-                                        " and (" & GetIsNullForSQL() & "(Status,0) <>  3 or  " & GetIsNullForSQL() & _
-                                        "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & "') " & _
-                                        " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
-                                        "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
-                                        "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
-                                        " where(t.basetype = 6) and t.code in (" & mAcTypeList & _
-                                        ") and at.Code=t.Code and at.BranchCode between  " & mBranchCode & _
-                                        " and  " & mToBrCode & "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
+                        ' Month-table query with the same shape as the one above. Here the
+                        ' Debit and Credit sums are limited to trndate equal to the report
+                        ' date. The deposit-date test pairs depositdate with rows not in
+                        ' status 3, and renewaldate with status 3 rows.
+                        l_SQLString = " select at.BranchCode,t.code,t.alphacode, " & _
+                                    " " & GetIsNullForSQL() & "(sum(f.ClosingBalance),0) as OpBalance," & _
+                                    " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
+                                    "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
+                                    "' and type<26 and type<>21 and authorised =1 and " & _
+                                    GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr > 3  ),0)  as Debit,  " & _
+                                    " " & GetIsNullForSQL() & "((select  sum(amount) from " & mTableName & _
+                                    "  where trndate = '" & GetDateStringForSQL(mvrReportFor) & _
+                                    "' and type<26  and type<>21 and authorised =1 and  " & _
+                                    GetIsNullForSQL() & "(status,0) =0 and actype =t.Code and BranchCode = at.BranchCode and crdr < 4  ),0)  as Credit " & _
+                                    " from  accounttype t, AccountTypeBranchParameters at  " & _
+                                    " left outer join " & _
+                                    " (Select scheme, BranchCode, sum(Depositamount) as ClosingBalance " & _
+                                    " from depositmaster where ((depositdate < '" & GetDateStringForSQL(mvrReportFor) & _
+                                    "' and " & GetIsNullForSQL() & "(status,0)<> 3) or (renewaldate < '" & _
+                                    GetDateStringForSQL(mvrReportFor) & "' and " & GetIsNullForSQL() & _
+                                    "(status,0) = 3)) and dateofdeposit < '" & _
+                                    GetDateStringForSQL(mvrReportFor) & "' " & _
+                                    " and (" & GetIsNullForSQL() & "(Status,0) <>  3 or  " & GetIsNullForSQL() & _
+                                    "(status,0) = 3 and renewaldate <'" & GetDateStringForSQL(mvrReportFor) & "') " & _
+                                    " and (" & GetIsNullForSQL() & "(status,0) <> 9 or (" & GetIsNullForSQL() & _
+                                    "(status,0) = 9 and closingdate >= '" & GetDateStringForSQL(mvrReportFor) & _
+                                    "')) group by scheme, BranchCode ) f on f.scheme = at.Code and f.BranchCode = at.BranchCode " & _
+                                    " where(t.basetype = 6) and t.code in (" & mAcTypeList & _
+                                    ") and at.Code=t.Code and at.BranchCode between  " & mBranchCode & _
+                                    " and  " & mToBrCode & "  and at.Live=1  group by at.BranchCode,t.alphacode,t.code "
 
-                            mOpendep = OpenDataTable(l_SQLString)
-                        End If
-
+                        mOpendep = OpenDataTable(l_SQLString)
                     End If
 
-                    ' When GetReport fails, l_SQLString is never assigned and mOpendep is still
-                    ' the empty table from the declarations. The zero-row check below then returns
-                    ' Nothing.
-                    AddToLog("GetTDExceptionalReport", l_SQLString)
+                End If
 
-                    ' Codes 31 and 33 clear blndata explicitly when there are no rows. The other
-                    ' codes leave the caller's value untouched on that path.
-                    If mOpendep.Rows.Count = 0 Then
-                        blndata = False
-                        rptDoc = Nothing
-                        GoTo err1
-                    End If
+                ' When GetReport fails, l_SQLString is never assigned and mOpendep is still
+                ' the empty table from the declarations. The zero-row check below then returns
+                ' Nothing.
+                AddToLog("GetTDExceptionalReport", l_SQLString)
 
-                    ' Codes 31 and 33 look up their header objects in the first section of
-                    ' PageHeaderArea1, not through Sections(1).
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "DAILY EXTRACT REPORT FOR THE DATE OF  : " & mvrReportFor.ToString("dd/MMM/yyyy")
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = UserId & " / " & TerminalId
+                ' Codes 31 and 33 clear blndata explicitly when there are no rows. The other
+                ' codes leave the caller's value untouched on that path.
+                If mOpendep.Rows.Count = 0 Then
+                    blndata = False
+                    rptDoc = Nothing
+                    GoTo err1
+                End If
+
+                ' Codes 31 and 33 look up their header objects in the first section of
+                ' PageHeaderArea1, not through Sections(1).
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "DAILY EXTRACT REPORT FOR THE DATE OF  : " & mvrReportFor.ToString("dd/MMM/yyyy")
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = UserId & " / " & TerminalId
 
 
-                    myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
-                Catch ex As Exception
-                    Throw
-                End Try
+                myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
 
                 blndata = True
             ElseIf mintExceptionRep = 33 Then
-                Try
-                    If myExReport.GetReport(10198, 1) Then
+                If myExReport.GetReport(10198, 1) Then
 
-                        If mvrReportFor = mvrWorkingDate Then
-                            mTableName = "dailytransactions"
-                        Else
-                            mTableName = GetTrnMonthTableName(mvrReportFor)
-                        End If
-
-                        ' Selects system-generated, status 0 transactions from voucher source 201
-                        ' with crdr 3 on the report date. They must belong to deposits with
-                        ' interestindicator 2 whose interestamount differs from interestpaid. An
-                        ' account drops out if the same day holds a crdr 6 entry with the same
-                        ' deposit number and tdbatchnumber. Accounts with status 9, or whose
-                        ' branch differs from the transaction's branch, are also left out. Rows
-                        ' come ordered by acno.
-                        l_SQLString = " select t.Auto,t.Acno,a.Name,at.AlphaCode,at.AccountName, " & _
-                                       "t.Amount,t.TrnDate,t.BranchCode,t.Particulars,t.EntryNode, " & _
-                                       "t.ScrollID, t.AcType, d.DepositNumber, d.DepositAmount, d.DepositDate, d.MaturityDate " & _
-                                       " from " & mTableName & "  t,depositmaster d " & _
-                                       " inner join accounts a on d.Acno = a.Acno " & _
-                                       " inner join accounttype at on a.actype = at.Code " & _
-                                       " where t.depositnumber <> 0 And " & GetIsNullForSQL() & _
-                                       "(t.status,0) = 0 And t.systemgenerated = 1 And t.vouchertakenfrom = 201 " & _
-                                       " and trndate = '" & GetDateStringForSQL(mvrReportFor) & "' " & _
-                                       " and t.acno =d.acno and t.depositnumber =d.depositnumber and d.interestindicator = 2  " & _
-                                       " and t.crdr = 3 " & _
-                                       " and d.interestamount <>  d.interestpaid " & _
-                                       "    and d.acno not in(select acno from " & mTableName & " where " & GetIsNullForSQL() & _
-                                       "(status,0) = 0 and trndate = '" & GetDateStringForSQL(mvrReportFor) & "' and systemgenerated = 1 " & _
-                                       "    and vouchertakenfrom = 201 and depositnumber = t.depositnumber and crdr = 6 and tdbatchnumber = t.tdbatchnumber) and " & _
-                                       GetIsNullForSQL() & "(a.Status,0)<>9 and a.BranchCode = t.BranchCode " & _
-                                       " order by t.acno "
-
-                        ' The values spliced into this text are the table name chosen above and
-                        ' dates from GetDateStringForSQL.
-                        mOpendep = OpenDataTable(l_SQLString)
-
-                    End If
-                    ' Same as for code 31: if GetReport fails, mOpendep is still empty and the
-                    ' check below returns Nothing.
-                    AddToLog("GetTDExceptionalReport", l_SQLString)
-
-                    If mOpendep.Rows.Count = 0 Then
-                        blndata = False
-                        rptDoc = Nothing
-                        GoTo err1
+                    If mvrReportFor = mvrWorkingDate Then
+                        mTableName = "dailytransactions"
+                    Else
+                        mTableName = GetTrnMonthTableName(mvrReportFor)
                     End If
 
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "DEPOSIT INTEREST NOT PAID REPORT FOR THE DATE OF  : " & mvrReportFor.ToString("dd/MMM/yyyy")
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-                    CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = UserId & " / " & TerminalId
+                    ' Selects system-generated, status 0 transactions from voucher source 201
+                    ' with crdr 3 on the report date. They must belong to deposits with
+                    ' interestindicator 2 whose interestamount differs from interestpaid. An
+                    ' account drops out if the same day holds a crdr 6 entry with the same
+                    ' deposit number and tdbatchnumber. Accounts with status 9, or whose
+                    ' branch differs from the transaction's branch, are also left out. Rows
+                    ' come ordered by acno.
+                    l_SQLString = " select t.Auto,t.Acno,a.Name,at.AlphaCode,at.AccountName, " & _
+                                   "t.Amount,t.TrnDate,t.BranchCode,t.Particulars,t.EntryNode, " & _
+                                   "t.ScrollID, t.AcType, d.DepositNumber, d.DepositAmount, d.DepositDate, d.MaturityDate " & _
+                                   " from " & mTableName & "  t,depositmaster d " & _
+                                   " inner join accounts a on d.Acno = a.Acno " & _
+                                   " inner join accounttype at on a.actype = at.Code " & _
+                                   " where t.depositnumber <> 0 And " & GetIsNullForSQL() & _
+                                   "(t.status,0) = 0 And t.systemgenerated = 1 And t.vouchertakenfrom = 201 " & _
+                                   " and trndate = '" & GetDateStringForSQL(mvrReportFor) & "' " & _
+                                   " and t.acno =d.acno and t.depositnumber =d.depositnumber and d.interestindicator = 2  " & _
+                                   " and t.crdr = 3 " & _
+                                   " and d.interestamount <>  d.interestpaid " & _
+                                   "    and d.acno not in(select acno from " & mTableName & " where " & GetIsNullForSQL() & _
+                                   "(status,0) = 0 and trndate = '" & GetDateStringForSQL(mvrReportFor) & "' and systemgenerated = 1 " & _
+                                   "    and vouchertakenfrom = 201 and depositnumber = t.depositnumber and crdr = 6 and tdbatchnumber = t.tdbatchnumber) and " & _
+                                   GetIsNullForSQL() & "(a.Status,0)<>9 and a.BranchCode = t.BranchCode " & _
+                                   " order by t.acno "
 
-                    myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
+                    ' The values spliced into this text are the table name chosen above and
+                    ' dates from GetDateStringForSQL.
+                    mOpendep = OpenDataTable(l_SQLString)
+
+                End If
+                ' Same as for code 31: if GetReport fails, mOpendep is still empty and the
+                ' check below returns Nothing.
+                AddToLog("GetTDExceptionalReport", l_SQLString)
+
+                If mOpendep.Rows.Count = 0 Then
+                    blndata = False
+                    rptDoc = Nothing
+                    GoTo err1
+                End If
+
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "DEPOSIT INTEREST NOT PAID REPORT FOR THE DATE OF  : " & mvrReportFor.ToString("dd/MMM/yyyy")
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
+                CType(myExReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = UserId & " / " & TerminalId
+
+                myExReport.m_Report.Database.Tables(0).SetDataSource(mOpendep)
 
 
-                Catch ex As Exception
-                    Throw
-                End Try
 
                 blndata = True
 
