@@ -119,8 +119,7 @@ Partial Public Class ClsReport2
                         strSQL = strSQL & " and UPPER(at.CurrencyCode) = '" & pCurreancy.ToUpper.Replace("'", "''") & "' "
                     End If
 
-                    If Val(mlngStLedger) = 0 Then
-                    Else
+                    If Val(mlngStLedger) <> 0 Then
                         strSQL = strSQL & " and a.ledger between " & mlngStLedger & " and " & mlngEndLedger & " "
                     End If
 
