@@ -131,6 +131,8 @@ Partial Public Class ClsReport2
         ' the subreport only in that case.
         Dim rsSuretyAc As DataTable
         Dim tempTable As String
+        ' The closed-account filter of the pStatus <> 0 branches, built once per run.
+        Dim closedCond As String = ""
         Dim SQS As New StringBuilder
         Dim rsTemp As DataTable = New DataTable
         Dim clsRep As New clsCallReport
@@ -143,6 +145,11 @@ Partial Public Class ClsReport2
                     ' A '#' prefix makes this a SQL Server local temporary table. The suffix uses
                     ' the 12-hour clock, so a run at 14:15:30 gives "#tmpLoanMatReg021530".
                     tempTable = "#tmpLoanMatReg" & Now.ToString("hhmmss")
+                    ' With pStatus <> 0, closed accounts are kept when they closed between
+                    ' pStClDate and pEnClDate; this text goes into every statement below.
+                    If pStatus <> 0 Then
+                        closedCond = " and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' ))"
+                    End If
                     ' baseType "5" lists term loans only. Any other value, including the default
                     ' "", also adds base type 4 limit accounts by renewal date.
                     If baseType = "5" Then
@@ -169,7 +176,7 @@ Partial Public Class ClsReport2
                             ' appear as well. Closed accounts are kept only when
                             ' they closed between pStClDate and pEnClDate, and both must convert
                             ' to Date.
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                         End If
@@ -202,14 +209,14 @@ Partial Public Class ClsReport2
                             SQS.Append(" into " & tempTable)
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                             SQS.Append(" union ")
                             SQS.Append(" select l.acno,a.name,l.amount principle,l.renewaldate loanmaturitydate,l.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ,l.DocumentDate  as Disbursementdate,(select top 1 b.descr from trndirectchargesentry t ,actioncode b where t.actionCode = b.code and   acno=a.acno order by trndate desc) as Remarks,a.actype ")
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" and " & GetIsNullForSQL() & "(l.status,0) <> 9 and  " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
                         End If
                     End If
@@ -230,6 +237,11 @@ Partial Public Class ClsReport2
                 Else
                     ' Other bank natures use the same filters but leave out disbursement date,
                     ' remarks and account type, and have no guarantor subreport.
+                    ' With pStatus <> 0, closed accounts are kept when they closed between
+                    ' pStClDate and pEnClDate; this text goes into every statement below as well.
+                    If pStatus <> 0 Then
+                        closedCond = " and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' ))"
+                    End If
                     If baseType = "5" Then
                         If pStatus = 0 Then
                             'checking only working set
@@ -244,7 +256,7 @@ Partial Public Class ClsReport2
                             SQS.Append(" select l.acno,a.name,l.principle,l.loanmaturitydate,la.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                         End If
@@ -266,14 +278,14 @@ Partial Public Class ClsReport2
                             SQS.Append(" select l.acno,a.name,l.principle,l.loanmaturitydate,la.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from loandetails l inner join accounts a on l.acno=a.acno and a.basetype=" & 5)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.loanmaturitydate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" inner join accountmaster am on a.acno = am.acno ")
                             SQS.Append(" left join limitaccount la on l.acno = la.acno ")
                             SQS.Append(" union ")
                             SQS.Append(" select l.acno,a.name,l.amount principle,l.renewaldate loanmaturitydate,l.sanctiondate ,am.clearbalance,am.Interestind7,am.penalinterestind7  ")
                             SQS.Append(" from limitaccount l inner join accounts a on l.acno=a.acno and a.basetype=" & 4)
                             SQS.Append(" and l.acno  between " & StAcNo & " and " & EndAcNo)
-                            SQS.Append(" and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' )) and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
+                            SQS.Append(closedCond & " and l.renewaldate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(endDate, False) & "' ")
                             SQS.Append(" and " & GetIsNullForSQL() & "(l.status,0) <> 9 and " & GetIsNullForSQL() & "(l.todatint,0) not in (1,2) inner join accountmaster am on a.acno = am.acno ")
                         End If
                     End If
