@@ -173,6 +173,8 @@ Partial Public Class ClsReport2 : Inherits clsCommon
         Dim oDt1 As DataTable
         Dim strTempCustomerTable As String = ""
         Dim strSQL, strDetName As String
+        ' The CustomerTypeList test shared by the five "...ProofReq=1" updates below.
+        Const cTypeListCond As String = " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) "
 
         Try
 
@@ -266,7 +268,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                             " and m.Society=1))" & _
                         " and (c.country is null or m.Country=c.country)" & _
                         " and (m.DocumentCategory=1 or m.DocumentCategory=3)" & _
-                        " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) ", False, 180)
+                        cTypeListCond, False, 180)
 
             ' As for identity above, a document master applies when its flag for the customer's
             ' base type (1 to 6) is set, its country matches or the customer has no country, and
@@ -282,7 +284,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                            " and m.Society=1))" & _
                        " and (c.country is null or m.Country=c.country)" & _
                        " and (m.DocumentCategory=2 or m.DocumentCategory=3)" & _
-                       " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) ", False, 180)
+                       cTypeListCond, False, 180)
 
             ExecuteQuery("update c set DeathProofReq=1 from " & strTempCustomerTable & " c, CustomerDocument  m where ((c.basetype=1 " & _
                           " and m.Individual=1) or (c.basetype=2 " & _
@@ -293,7 +295,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                               " and m.Society=1))" & _
                           " and (c.country is null or m.Country=c.country)" & _
                           " and m.DocumentCategory=4" & _
-                          " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) ", False, 180)
+                          cTypeListCond, False, 180)
 
 
             ExecuteQuery("update c set KYCProofReq=1 from " & strTempCustomerTable & " c, CustomerDocument  m where ((c.basetype=1 " & _
@@ -305,7 +307,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                         " and m.Society=1))" & _
                     " and (c.country is null or m.Country=c.country)" & _
                     " and m.DocumentCategory=5" & _
-                    " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) ", False, 180)
+                    cTypeListCond, False, 180)
 
             ExecuteQuery("update c set GovtProofReq=1 from " & strTempCustomerTable & " c, CustomerDocument  m where ((c.basetype=1 " & _
                         " and m.Individual=1) or (c.basetype=2 " & _
@@ -316,7 +318,7 @@ Partial Public Class ClsReport2 : Inherits clsCommon
                             " and m.Society=1))" & _
                         " and (c.country is null or m.Country=c.country)" & _
                         " and m.DocumentCategory=6" & _
-                        " and (m.CustomerTypeList is null or m.CustomerTypeList = cast(c.customertype as varchar) or (m.CustomerTypeList like cast(c.customertype as varchar) + ',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+',%') or (m.CustomerTypeList like '%,'+cast(c.customertype as varchar)+'')) ", False, 180)
+                        cTypeListCond, False, 180)
 
             ' The inner join drops customers whose CustomerType has no CustomerTypeControl row.
             strSQL = "Select d.*,c.Description from " & strTempCustomerTable & " d, CustomerTypeControl c where d.CustomerType=c.CustomerType "
