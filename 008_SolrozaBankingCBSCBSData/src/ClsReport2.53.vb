@@ -68,27 +68,21 @@ Partial Public Class ClsReport2
                 Return Nothing
             End If
 
-            ' Any error in this block, including binding the data, is passed to the outer
-            ' handler.
-            Try
-                If mvarOpenDate = toDate Then
-                    ' A single-day run shows the open date in the title.
-                    mOnDateStr = " ON " & mvarOpenDate.ToString("dd/MM/yyyy")
-                Else
-                    mOnDateStr = " For " & mvarOpenDate.ToString("dd/MM/yyyy") & " - " & CDate(toDate).ToString("dd/MM/yyyy")
-                End If
+            If mvarOpenDate = toDate Then
+                ' A single-day run shows the open date in the title.
+                mOnDateStr = " ON " & mvarOpenDate.ToString("dd/MM/yyyy")
+            Else
+                mOnDateStr = " For " & mvarOpenDate.ToString("dd/MM/yyyy") & " - " & CDate(toDate).ToString("dd/MM/yyyy")
+            End If
 
-                RepCall.m_Report.Database.Tables(0).SetDataSource(mtable)
+            RepCall.m_Report.Database.Tables(0).SetDataSource(mtable)
 
 
-                DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "DUPLICATE CUSTOMER OPENED REGISTER " & mOnDateStr
-                DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
-                DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & " / " & terminalid
-                ' usCulture keeps the printed system date the same on every machine culture.
-                DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = Now.ToString(SQLDATEFORMAT(False), usCulture)
-            Catch ex As Exception
-                Throw
-            End Try
+            DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "DUPLICATE CUSTOMER OPENED REGISTER " & mOnDateStr
+            DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
+            DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & " / " & terminalid
+            ' usCulture keeps the printed system date the same on every machine culture.
+            DirectCast(RepCall.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtSysDate"), TextObject).Text = Now.ToString(SQLDATEFORMAT(False), usCulture)
             blnData = True
             Return RepCall.m_Report
         Catch ex As Exception
@@ -173,7 +167,7 @@ Partial Public Class ClsReport2
 
                     ' Keeps one row from the CTE through rownum < 2. The result is 0 when no
                     ' interest was applied on or before the as-of date.
-                    sqlStr.Append("nvl((select int7 from Int7appldt where acno=a.acno and intapplydate < =" & IIf(mDtpFor <> #12:00:00 AM#, "'" & GetDateStringForSQL(mDtpFor, False) & "'", "'" & GetDateStringForSQL(mworkingdate, False) & "'") & " and rownum < 2),0) as int7int,")
+                    sqlStr.Append("nvl((select int7 from Int7appldt where acno=a.acno and intapplydate < ='" & GetDateStringForSQL(If(mDtpFor <> #12:00:00 AM#, mDtpFor, mworkingdate), False) & "' and rownum < 2),0) as int7int,")
                     sqlStr.Append("PN.Name as PresidentNM,VPN.Name as VicePresidentNM,")
 
                     sqlStr.Append("(select rate1 from IntRateMst where acno = a.acno and rownum < 2) rate1 ")
