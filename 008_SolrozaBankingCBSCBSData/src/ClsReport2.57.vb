@@ -147,7 +147,7 @@ Partial Public Class ClsReport2
             AddToLog("GetSingleInterestStatement", sSql)
 
             If dtData.Rows.Count = 0 Then
-                If Not mReport.m_Report Is Nothing Then mReport.m_Report.Close() : mReport.m_Report.Dispose()
+                mReport.m_Report.Close() : mReport.m_Report.Dispose()
                 blnData = False
                 Return Nothing
             End If
@@ -163,7 +163,7 @@ Partial Public Class ClsReport2
             Return mReport.m_Report
 
         Catch ex As Exception
-            If Not mReport.m_Report Is Nothing Then mReport.m_Report.Close() : mReport.m_Report.Dispose()
+            mReport.m_Report.Close() : mReport.m_Report.Dispose()
             Throw LANVOVEXError(ex, "GetSingleInterestStatement", g_modName, True)
         Finally
             If Not dtData Is Nothing Then dtData.Clear() : dtData.Dispose() : dtData = Nothing

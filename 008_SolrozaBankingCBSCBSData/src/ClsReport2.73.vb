@@ -89,7 +89,7 @@ Partial Public Class ClsReport2
                 blnData = True
             End If
         Catch ex As Exception
-            If mcallReport IsNot Nothing AndAlso mcallReport.m_Report IsNot Nothing Then mcallReport.m_Report.Close()
+            mcallReport.m_Report.Close()
             Throw LANVOVEXError(ex, "GetCreditCommitmentReport", g_modName, True)
         Finally
             StrSQL = Nothing : DT = Nothing
