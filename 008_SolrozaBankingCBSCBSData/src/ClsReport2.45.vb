@@ -15,7 +15,6 @@ Partial Public Class ClsReport2
         Dim dTable As New DataTable
         Dim dPINHistoryTable As New DataTable
         Dim clscallreport As New clsCallReport
-        Dim fromdate1 As Date
         Dim todate1 As Date
 
         Try
@@ -24,7 +23,6 @@ Partial Public Class ClsReport2
                 ' The query window runs from the start date up to, but not including, the day
                 ' after the end date. For example, 10-Mar to 12-Mar searches from 10-Mar up to
                 ' 13-Mar, so every time on 12-Mar is covered.
-                fromdate1 = FromDate
                 todate1 = DateAdd(DateInterval.Day, 1, ToDate)
 
                 If RptSelected = 0 Then
@@ -34,14 +32,14 @@ Partial Public Class ClsReport2
                                    " IBPinGenerateHistory.OldPin, IBPinGenerateHistory.NewPin, IBPinGenerateHistory.GenerateTime, IBPinGenerateHistory.WorkingDate, " & _
                                    " IBPinGenerateHistory.Oprerator, IBPinGenerateHistory.TerminalID, IBPinGenerateHistory.ClientIP, Users.AlphaCode AS OPR " & _
                                    " FROM IBPinGenerateHistory LEFT OUTER JOIN " & _
-                                   " Users ON IBPinGenerateHistory.Oprerator = Users.Code   where GenerateTime >= '" & GetDateStringForSQL(fromdate1, False) & "' and GenerateTime < '" & GetDateStringForSQL(todate1, False) & "' "
+                                   " Users ON IBPinGenerateHistory.Oprerator = Users.Code   where GenerateTime >= '" & GetDateStringForSQL(FromDate, False) & "' and GenerateTime < '" & GetDateStringForSQL(todate1, False) & "' "
                 Else
                     ' PrintTime is aliased as GenerateTime so both queries feed the same layout
                     ' field. This query has no OldPin or NewPin columns.
                     strSQLstring = " SELECT " & PinSelected & " AS PinStatus,  IPH.Auto, IPH.PinType, IPH.CustId, IPH.UserID, IPH.PrintTime as GenerateTime, IPH.WorkingDate, IPH.Oprerator, IPH.TerminalID, IPH.ClientIP, " & _
                                    " Users.AlphaCode AS OPR " & _
                                    " FROM IBPinPrintHistory  IPH LEFT OUTER JOIN " & _
-                                   " Users ON IPH.Oprerator = Users.Code  where PrintTime >=  '" & GetDateStringForSQL(fromdate1, False) & "' and PrintTime < '" & GetDateStringForSQL(todate1, False) & "'"
+                                   " Users ON IPH.Oprerator = Users.Code  where PrintTime >=  '" & GetDateStringForSQL(FromDate, False) & "' and PrintTime < '" & GetDateStringForSQL(todate1, False) & "'"
                 End If
 
                 ' Both queries above already end in a where clause, so this pin type filter joins
