@@ -22,7 +22,6 @@ Partial Public Class ClsReport2
         Dim strAcsql As String
         Dim strLimitCondt As String
         Dim strACTypeCondt As String
-        Dim strCurr As String
         Dim strDrawingPower As String
         Dim rsEVBEFEN As New DataTable
         Dim mClsReport As New clsCallReport
@@ -35,7 +34,6 @@ Partial Public Class ClsReport2
         strLimitCondt = String.Empty
         strACTypeCondt = String.Empty
         pReportHead = String.Empty
-        strCurr = String.Empty
 
         Try
             mBankNature = mBankParameters.GetBankNature
@@ -67,9 +65,8 @@ Partial Public Class ClsReport2
 
             If pCurr <> "ALL" Then
                 ' Single quotes are doubled so the currency code stays inside its SQL literal.
-                strCurr = " and a.CurrencyCode = '" & If(pCurr, String.Empty).Replace("'", "''") & "'"
+                strAcsql = strAcsql & " and a.CurrencyCode = '" & If(pCurr, String.Empty).Replace("'", "''") & "'"
             End If
-            strAcsql = strAcsql & strCurr
             ' The optional dates default to Date.MinValue. If they are omitted, the date range
             ' path runs rather than the working-day path. The comparison also includes the time
             ' part, so both dates must equal mworkingdate exactly.
