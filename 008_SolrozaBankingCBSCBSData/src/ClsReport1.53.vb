@@ -17,16 +17,12 @@ Partial Public Class ClsReport1
         Dim strIsNull As String = GetIsNullForSQL()
         Dim drVar As System.Data.DataRow
         Dim is_in_cr, is_in_dr, is_out_cr, is_out_dr, net_turnover_out_cr_minus, net_turnover_out_dr_minus, crturvch, drturvch As Decimal
-        Dim fixedopbal, opbal As Decimal
+        Dim opbal As Decimal
         Dim StartDate As Date
-        Dim intNoofMonths As Short
         Dim IntCountDr, IntCountcr As Short
 
         Try
             blnDataFound = False
-            ' Counts calendar months inclusively, e.g. 15 Jan to 3 Mar gives a DateDiff of 2, plus
-            ' 1 makes 3.
-            intNoofMonths = DateDiff(Microsoft.VisualBasic.DateInterval.Month, mStartDate, mEndDate) + 1
             ' Picks the transaction source. A range of only the working date reads
             ' DailyTransactions. A single month not touching the working date reads that month's
             ' table. A single month ending on the working date unions both. Multi-month ranges use
@@ -141,7 +137,6 @@ Partial Public Class ClsReport1
                     opbal = 0
                     dr("OpeningBal") = drVar("OpeningBal")
                     dr("FixedOpBal") = IIf(IsDBNull(dr("OpeningBal")), 0, dr("OpeningBal"))
-                    fixedopbal = dr("FixedOpBal")
                     StartDate = mStartDate
                     is_in_dr = 0
                     is_out_cr = 0
