@@ -27,11 +27,9 @@ Partial Public Class ClsReport1
 		Dim drmaxTrnOver As Decimal
 		Dim DrMinTrnOver As Decimal
 		Dim TotalNoDrBal As Decimal
-		Dim OpeningBal As Decimal
 		Dim yno As Decimal
 		Dim totvch As Decimal
 		Dim tday As Short
-		Dim tMonth As Short
 		Dim iCount As Short
 
 		Dim strSQL As New System.Text.StringBuilder
@@ -58,9 +56,6 @@ Partial Public Class ClsReport1
 			culture = Nothing
 
 			ShowMonthlyTurnover = False
-            ' Counts calendar months touched, not elapsed months. For example, 15 Jan to 2 Mar
-            ' gives a DateDiff of 2, plus 1, so 3.
-            tMonth = CShort(DateDiff(DateInterval.Month, mStartDate, mEndDate) + 1)
             mStart = GetDateStringForSQL(mStartDate, False)
             mEnd = GetDateStringForSQL(mEndDate, False)
 
@@ -234,7 +229,6 @@ Partial Public Class ClsReport1
                     rwNew.Item("OpeningBal") = IIf(IsDBNull(dr("opBal")), 0, dr("opBal"))
 
                     rwNew.Item("FixedOpBal") = IIf(IsDBNull(rwNew.Item("OpeningBal")), 0, rwNew.Item("OpeningBal"))
-                    OpeningBal = rwNew.Item("FixedOpBal")
                     CrTotalTurnOver = 0
                     crmaxTrnOver = 0
                     CrMinTrnOver = 0
