@@ -41,13 +41,13 @@ Partial Public Class ClsReport1
                 sql = "select a.OpeningBalance ,m.TrnDate from  dailytransactions m ,accounts a " & _
                      " where m.acno = a.acno and m.acno = " & acno & " and m.trndate between '" & GetDateStringForSQL(CDate(FrDate), False) & "' and '" & GetDateStringForSQL(CDate(vToDate), False) & "'" & _
                      " and " & GetIsNullForSQL() & "(m.status,0)=0 and m.authorised=1 "
-                If CDate(FrDate) = CDate(mWorkingDate) Then sql = sql & " order by m.trndate "
-            End If
-
-            ' The union all is added only when the period ends on the working date but starts on
-            ' another day.
-            If Not CDate(FrDate) = CDate(mWorkingDate) And CDate(vToDate) = CDate(mWorkingDate) Then
-                sql = sql & " union all "
+                ' A period that also starts on the working date ends here with its order by; one
+                ' that starts on another day gets the union all with the monthly query below.
+                If CDate(FrDate) = CDate(mWorkingDate) Then
+                    sql = sql & " order by m.trndate "
+                Else
+                    sql = sql & " union all "
+                End If
             End If
 
             ' When the period starts on a day other than the working date, the monthly
