@@ -72,12 +72,17 @@ Partial Public Class ClsReport1
             End If
             strSelect = strSelect & " SELECT a.currencycode,a.Acno ,a.Name,am.PenalInterestInd7,am.AccumulatedInt  ,NPAInterest,InterestInd7 OverDueInt,PenalInterestInd7 ExtraInt,InsuranceChg,UnrecoverCharg OtherCharges,(l.dueinstalment-l.paidinstalment) installments, "
 
+            ' Oracle's effective Ind7 interest: the as-on date's applied figure, then the latest
+            ' earlier one from temp, then the master value. Selected below and tested again for
+            ' nature 11.
+            Dim strOracleInd7 As String = "nvl((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
+                            "  nvl((select Ind7Interest from temp im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
+                            " and rownum< 2 ),am.InterestInd7))"
+
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 ' On Oracle, the select ends here with no INTO and no GL columns, and the
                 ' resulting rows are read directly.
-                strSelect = strSelect & " nvl((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
-                            "  nvl((select Ind7Interest from temp im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
-                            " and rownum< 2 ),am.InterestInd7)) as InterestInd7 "
+                strSelect = strSelect & " " & strOracleInd7 & " as InterestInd7 "
             Else
                 ' Nature 16 shows both the live master figure and IntappliedInd7.
                 ' IntappliedInd7 is the applied Ind7 plus Dr interest, found with the same
@@ -188,14 +193,14 @@ Partial Public Class ClsReport1
             ' fallback as above), penal interest and accumulated interest are all zero. On the
             ' working date no rows are dropped. The final read sorts by acno in its own query.
             If bytBankNature = 11 Then
-                If Not CDate(fromDate) = mWorkingDate And DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
-                    strSelect = strSelect & " and not (nvl((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
-                            "  nvl((select Ind7Interest from temp im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
-                            " and rownum< 2 ),am.InterestInd7)) = 0 and nvl(penalinterestind7,0) = 0 and nvl(accumulatedint,0) = 0) order by a.acno "
-                ElseIf Not CDate(fromDate) = mWorkingDate Then
-                    strSelect = strSelect & " and not (isnull((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
+                If Not CDate(fromDate) = mWorkingDate Then
+                    If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
+                        strSelect = strSelect & " and not (" & strOracleInd7 & " = 0 and nvl(penalinterestind7,0) = 0 and nvl(accumulatedint,0) = 0) order by a.acno "
+                    Else
+                        strSelect = strSelect & " and not (isnull((select Ind7Interest from intapplieddetails im where im.acno = a.acno and  INTAPPLYDATE='" & strASONDate & "' )," & _
                             "   isnull((select top 1 Ind7Interest from intapplieddetails im where im.acno = a.acno  and im.INTAPPLYDATE<'" & strASONDate & "'" & _
                             " order by INTAPPLYDATE desc),am.InterestInd7)) = 0 and isnull(penalinterestind7,0) = 0 and isnull(accumulatedint,0) = 0) order by a.acno "
+                    End If
                 End If
             End If
 
