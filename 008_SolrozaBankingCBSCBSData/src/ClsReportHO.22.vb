@@ -79,23 +79,13 @@ Partial Public Class ClsReportHO
 
                         lCount = 2
 
-                        If RegionPrvStr Is Nothing Then
+                        If RegionPrvStr IsNot Nothing AndAlso RegionPrvStr = drArray(i)("Region") & "" Then
 
-                            RegionPrvStr = drArray(i)("Region") & ""
-
-                        Else
-
-                            If RegionPrvStr = drArray(i)("Region") & "" Then
-
-                                GoTo Next_Record_1
-
-                            Else
-
-                                RegionPrvStr = drArray(i)("Region") & ""
-
-                            End If
+                            GoTo Next_Record_1
 
                         End If
+
+                        RegionPrvStr = drArray(i)("Region") & ""
 
                         strOut = ""
 
