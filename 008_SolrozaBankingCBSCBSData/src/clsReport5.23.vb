@@ -806,12 +806,7 @@ Partial Public Class clsReport5
                 ' For system-generated rows only, type 26 is admitted by rewriting "a.type<26" in
                 ' the finished query text.
                 If TrnType = 2 Then
-                    srtsystemUser = Replace(srtsystemUser, "a.type<26", "a.type<27")
-                    If pDayEB = 1 Then
-                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
-                    ElseIf pDayEB = 2 Then
-                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
-                    End If
+                    srtsystemUser = ApplyTrnType2(srtsystemUser, pDayEB)
                 End If
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -990,12 +985,7 @@ Partial Public Class clsReport5
                 End If
 
                 If TrnType = 2 Then
-                    srtsystemUser = Replace(srtsystemUser, "a.type<26", "a.type<27")
-                    If pDayEB = 1 Then
-                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
-                    ElseIf pDayEB = 2 Then
-                        srtsystemUser = Replace(srtsystemUser, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
-                    End If
+                    srtsystemUser = ApplyTrnType2(srtsystemUser, pDayEB)
                 End If
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -1052,12 +1042,7 @@ Partial Public Class clsReport5
 
 
                 If TrnType = 2 Then
-                    Str = Replace(Str, "a.type<26", "a.type<27")
-                    If pDayEB = 1 Then
-                        Str = Replace(Str, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
-                    ElseIf pDayEB = 2 Then
-                        Str = Replace(Str, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
-                    End If
+                    Str = ApplyTrnType2(Str, pDayEB)
                 End If
 
                 AddToLog("GetCreditClearing", Str)
@@ -1121,6 +1106,21 @@ Partial Public Class clsReport5
 
         End Try
 
+    End Function
+
+    ''' <summary>
+    ''' The system-generated (TrnType 2) rewrite of a finished query: "a.type<26" becomes
+    ''' "a.type<27", and pDayEB 1 or 2 adds the VoucherTakenFrom filter after
+    ''' " and a.authorised = 1 ". Used for both summaries and the detail query.
+    ''' </summary>
+    Private Shared Function ApplyTrnType2(ByVal sql As String, ByVal pDayEB As Integer) As String
+        sql = Replace(sql, "a.type<26", "a.type<27")
+        If pDayEB = 1 Then
+            sql = Replace(sql, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom = 195 ")
+        ElseIf pDayEB = 2 Then
+            sql = Replace(sql, " and a.authorised = 1 ", " and a.authorised = 1 and a.VoucherTakenFrom in (191,192 ) ")
+        End If
+        Return sql
     End Function
 
 End Class
