@@ -91,14 +91,14 @@ Partial Public Class DataCommon
                 ' only if its threshold is positive and not above the amount, its clear balance is
                 ' at least MinBalForMobileAlert, its basetype is not 1 and it has a customer.
                 varStr.AppendLine("            IF p_pCrDr>3 THEN  ")
-                varStr.AppendLine("                select nvl(am.clearbalance,0),a.customernumber,a.currencycode Into v_tmpClearBal,v_tmpCustNo,v_tmpAcCy  ")
+                varStr.AppendLine("                select max(nvl(am.clearbalance,0)),max(a.customernumber),max(a.currencycode) Into v_tmpClearBal,v_tmpCustNo,v_tmpAcCy  ")
                 varStr.AppendLine("                from accounts a,accountmaster am,accounttype at  ")
                 varStr.AppendLine("                where a.acno=am.acno and a.actype=at.code and a.basetype<>1 and a.currencycode=at.currencycode and a.acno=p_pAcno and at.TrnAmtForMobileAlert>0  ")
                 varStr.AppendLine("                and a.customernumber>0 and at.TrnAmtForMobileAlert<=p_pAmount and am.clearbalance>=at.MinBalForMobileAlert;  ")
                 varStr.AppendLine("            END IF; ")
 
                 varStr.AppendLine("            IF p_pCrDr<=3 THEN  ")
-                varStr.AppendLine("                select NVL(am.clearbalance,0),a.customernumber,a.currencycode Into v_tmpClearBal,v_tmpCustNo,v_tmpAcCy ")
+                varStr.AppendLine("                select max(NVL(am.clearbalance,0)),max(a.customernumber),max(a.currencycode) Into v_tmpClearBal,v_tmpCustNo,v_tmpAcCy ")
                 varStr.AppendLine("                from accounts a,accountmaster am,accounttype at  ")
                 varStr.AppendLine("                where a.acno=am.acno and a.actype=at.code and a.basetype<>1 and a.currencycode=at.currencycode and a.acno=p_pAcno and at.TrnAmtForMobileAlertCr>0  ")
                 varStr.AppendLine("                and a.customernumber>0 and at.TrnAmtForMobileAlertCr<=p_pAmount and am.clearbalance>=at.MinBalForMobileAlert;  ")
@@ -122,7 +122,7 @@ Partial Public Class DataCommon
                 ' for lack of data. With no phone on file, every value comes back null.
                 varStr.AppendLine("            Select max(c.cellno), max(c.providerid), max(p.descr) Into v_tmpCellNo,v_tmpProvID,v_tmpProvDescr  ")
                 varStr.AppendLine("            from CustCellDetails C, CellProviderMaster P where C.ProviderId = P.Code and C.CustId = v_tmpCustNo  ")
-                varStr.AppendLine("            and NVL(C.CellNo,'')<>'' and C.ProviderID>0 and Rownum<2;  ")
+                varStr.AppendLine("            and C.CellNo is not null and C.ProviderID>0 and Rownum<2;  ")
 
                 varStr.AppendLine("            IF v_tmpCellNo is NULL THEN ")
                 varStr.AppendLine("                v_tmpCellNo:=''; ")
@@ -130,7 +130,7 @@ Partial Public Class DataCommon
 
                 varStr.AppendLine("             ")
 
-                varStr.AppendLine("            IF v_tmpCellNo<>'' THEN  ")
+                varStr.AppendLine("            IF v_tmpCellNo is not NULL THEN  ")
                 varStr.AppendLine("                v_tmpStrAmt:=to_char(p_pAmount);  ")
                 varStr.AppendLine("                IF p_pCrDr<4 THEN   ")
                 varStr.AppendLine("                    v_tmpMsg:='Credited  ';   ")
@@ -148,6 +148,7 @@ Partial Public Class DataCommon
 
                 varStr.AppendLine("                /*Begin Transaction*/  ")
 
+                varStr.AppendLine("                LOCK TABLE alerts IN EXCLUSIVE MODE; ")
                 ' The next Auto is one past the highest in Alerts, or 1 when the table is empty.
                 varStr.AppendLine("                select NVL(max(auto),0)+1 into v_tmpAutoNo from alerts; ")
 
@@ -207,17 +208,18 @@ Partial Public Class DataCommon
                 varQuery &= " Declare @tmpProvDescr varchar(100) " & vbCrLf
                 varQuery &= " Declare @tmpAutoNo  int " & vbCrLf
                 varQuery &= " Declare @tmpMsg varchar(1000) " & vbCrLf
+                varQuery &= " select @poutErrMsg='',@poutReasonInd=0 " & vbCrLf
                 varQuery &= " if @pCheckSum is NULL " & vbCrLf
                 varQuery &= " Begin  " & vbCrLf
-                varQuery &= " select poutReasonID=99  " & vbCrLf
-                varQuery &= " select poutErrMsg='Key Cannot Be NULL'  " & vbCrLf
+                varQuery &= " select @poutReasonInd=99  " & vbCrLf
+                varQuery &= " select @poutErrMsg='Key Cannot Be NULL'  " & vbCrLf
                 varQuery &= " return  0  " & vbCrLf
                 varQuery &= " End  " & vbCrLf
                 ' Only the expected key lets the procedure go on; any other value ends it at once.
                 varQuery &= " if @pCheckSum<>'CHECKSUM_KEY_PLACEHOLDER' " & vbCrLf
                 varQuery &= " Begin  " & vbCrLf
-                varQuery &= " select poutReasonID=99  " & vbCrLf
-                varQuery &= " select poutErrMsg='Invalid Key'  " & vbCrLf
+                varQuery &= " select @poutReasonInd=99  " & vbCrLf
+                varQuery &= " select @poutErrMsg='Invalid Key'  " & vbCrLf
                 varQuery &= " return  0  " & vbCrLf
                 varQuery &= " End  " & vbCrLf
                 varQuery &= " if @pCrDr>3 " & vbCrLf
@@ -232,10 +234,10 @@ Partial Public Class DataCommon
                 varQuery &= " where a.acno=am.acno and a.actype=at.code and a.basetype<>1 and a.currencycode=at.currencycode and a.acno=@pAcno and at.TrnAmtForMobileAlertCr>0 " & vbCrLf
                 varQuery &= " and a.customernumber>0 and at.TrnAmtForMobileAlertCr<=@pAmount and am.clearbalance>=at.MinBalForMobileAlert " & vbCrLf
                 varQuery &= " End  " & vbCrLf
-                varQuery &= " if @tmpCustNo=0 " & vbCrLf
+                varQuery &= " if isnull(@tmpCustNo,0)=0 " & vbCrLf
                 varQuery &= " Begin " & vbCrLf
-                varQuery &= " select poutReasonID=1 " & vbCrLf
-                varQuery &= " select poutErrMsg='customer not found' " & vbCrLf
+                varQuery &= " select @poutReasonInd=1 " & vbCrLf
+                varQuery &= " select @poutErrMsg='customer not found' " & vbCrLf
                 varQuery &= " return " & vbCrLf
                 varQuery &= " End " & vbCrLf
                 varQuery &= " Begin " & vbCrLf
@@ -266,20 +268,20 @@ Partial Public Class DataCommon
                 ' The next Auto is read inside the transaction. A failed insert rolls back and
                 ' returns 0; a successful one commits and returns 1.
                 varQuery &= " Begin Transaction " & vbCrLf
-                varQuery &= " select @tmpAutoNo=isnull(max(auto),0)+1 from alerts " & vbCrLf
+                varQuery &= " select @tmpAutoNo=isnull(max(auto),0)+1 from alerts with (tablockx, holdlock) " & vbCrLf
                 varQuery &= " Begin Try " & vbCrLf
                 varQuery &= " Insert into Alerts(Auto,CustomerNumber,MobileNumber,Message,MobileAlert,Priority,ProviderID,EntryDate,NodeID,UserID) " & vbCrLf
                 varQuery &= " values(@tmpAutoNo,@tmpCustNo,@tmpCellNo,@tmpMsg,1,1,@tmpProvID,@pTrnDate,@pTerminalID,@pUserID) " & vbCrLf
                 varQuery &= " End Try " & vbCrLf
                 varQuery &= " Begin Catch " & vbCrLf
                 varQuery &= " RollBack Transaction " & vbCrLf
-                varQuery &= " select poutErrMsg=ERROR_MESSAGE() " & vbCrLf
-                varQuery &= " select poutReasonID=0 " & vbCrLf
+                varQuery &= " select @poutErrMsg=ERROR_MESSAGE() " & vbCrLf
+                varQuery &= " select @poutReasonInd=0 " & vbCrLf
                 varQuery &= " return 0 " & vbCrLf
                 varQuery &= " End Catch " & vbCrLf
                 varQuery &= " Commit Transaction " & vbCrLf
-                varQuery &= " select poutReasonID=1 " & vbCrLf
-                varQuery &= " select poutErrMsg='success' " & vbCrLf
+                varQuery &= " select @poutReasonInd=1 " & vbCrLf
+                varQuery &= " select @poutErrMsg='success' " & vbCrLf
                 varQuery &= " return 1 " & vbCrLf
                 varQuery &= " End " & vbCrLf
                 varQuery &= " End "
@@ -342,7 +344,8 @@ Partial Public Class DataCommon
             varQuery &= " @tmpcurrencyforamtperunit varchar(5)," & vbCrLf
             varQuery &= " @tmpCounter int," & vbCrLf
             varQuery &= " @tmpAutoNo  int, " & vbCrLf
-            varQuery &= " @tmpTblName varchar(25) " & vbCrLf
+            varQuery &= " @tmpTblName varchar(25), " & vbCrLf
+            varQuery &= " @tmpSql varchar(4000) " & vbCrLf
 
             ' A null key stops the run with reason 99 and return value 99 before any table is
             ' read.
@@ -382,10 +385,10 @@ Partial Public Class DataCommon
             ' window, it is the opening balance of a later balances row, else the account's own
             ' opening balance.
             varQuery &= "clbal=isnull(case when min(b.trndate)=@pFromTrnDate then min(b.closingbalance) else case when min(b.openingbalance)<min(b.closingbalance) then min(b.openingbalance) else min(b.closingbalance) end end,isnull((select top 1 b1.openingbalance from balances b1 where b1.acno=a.acno and b1.trndate>@pToTrnDate),min(a.openingbalance))), "
-            varQuery &= "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a, #@tmpTblName b,currency c,accounttype a1 where a.acno between @pFromAcno and @pToAcno and a.acno*=b.acno and "
+            varQuery &= "c.notrate , a1.amountperunit, a1.currencyforamtperunit from accounts a left outer join #@tmpTblName b on a.acno=b.acno and b.trndate between @pFromTrnDate and @pToTrnDate,currency c,accounttype a1 where a.acno between @pFromAcno and @pToAcno and "
             ' Only accounts of the given type are eligible. They must have a status other than 9,
             ' an authorised flag of 0 or null, and an opening date in the given range.
-            varQuery &= "IsNull(a.status,0)<>9 and (a.authorised=0 or a.authorised is null) and a.currencycode=c.code and a.actype=a1.code and a.actype=@pAcType and a.openingdate between @pFromAcOpenDate and @pToAcOpenDate and b.trndate between @pFromTrnDate and @pToTrnDate "
+            varQuery &= "IsNull(a.status,0)<>9 and (a.authorised=0 or a.authorised is null) and a.currencycode=c.code and a.actype=a1.code and a.actype=@pAcType and a.openingdate between @pFromAcOpenDate and @pToAcOpenDate "
             varQuery &= "group by b.acno,a.acno,a.name,c.NotRate,a1.amountperunit,a1.currencyforamtperunit )b1,currency c Where b1.currencyforamtperunit = c.Code order by b1.acno " & vbCrLf
             varQuery &= " Open tmpLottery_Cursor " & vbCrLf
             varQuery &= " FETCH NEXT FROM tmpLottery_Cursor into @tmpAcno,@tmpAcName,@tmpClBal,@tmpnoofunits, " & vbCrLf
@@ -403,8 +406,9 @@ Partial Public Class DataCommon
             varQuery &= " Begin Transaction" & vbCrLf
             ' The target table name comes from @pLotteryTblNm on each call, so the insert is built
             ' as text and run with exec.
-            varQuery &= " exec('insert into ' + @pLotteryTblNm + '(Acno,FromDate,ToDate,GenerateDate,MinBalance,TotalUnits,TicketNumber,AmountPerUnit,"
-            varQuery &= "CurrencyForAmtPerUnit,ConvRateForUnitCCy,ConvRateForAcnoCCy,IsPrinted,Status,Operator,D1000,D100)values(' + @tmpAcno + ',''' + @pFromTrnDate + ''',''' + @pToTrnDate + ''',''' + @pWorkingDate + ''',' + @tmpClBal + ',' + @tmpnoofunits + ',' + @tmpAutoNo + ',' + @tmpamountperunit + ',''' + @tmpcurrencyforamtperunit + ''',0,0,0,0,0,' + @tmpnoofunits + ',' + @tmpnoof100units +')') " & vbCrLf
+            varQuery &= " select @tmpSql='insert into ' + @pLotteryTblNm + '(Acno,FromDate,ToDate,GenerateDate,MinBalance,TotalUnits,TicketNumber,AmountPerUnit,"
+            varQuery &= "CurrencyForAmtPerUnit,ConvRateForUnitCCy,ConvRateForAcnoCCy,IsPrinted,Status,Operator,D1000,D100)values(' + cast(@tmpAcno as varchar(20)) + ',''' + convert(varchar(23),@pFromTrnDate,126) + ''',''' + convert(varchar(23),@pToTrnDate,126) + ''',''' + convert(varchar(23),@pWorkingDate,126) + ''',' + cast(@tmpClBal as varchar(20)) + ',' + cast(@tmpnoofunits as varchar(12)) + ',' + cast(@tmpAutoNo as varchar(12)) + ',' + cast(@tmpamountperunit as varchar(20)) + ',''' + @tmpcurrencyforamtperunit + ''',0,0,0,0,0,' + cast(@tmpnoofunits as varchar(12)) + ',' + cast(@tmpnoof100units as varchar(12)) + ')' " & vbCrLf
+            varQuery &= " exec(@tmpSql) " & vbCrLf
             varQuery &= " Commit Transaction " & vbCrLf
             varQuery &= " End " & vbCrLf
             ' Each full unit gets its own row with D1000 = 1. Every row carries the account's
@@ -415,10 +419,12 @@ Partial Public Class DataCommon
             varQuery &= " while @tmpCounter<=@tmpnoofunits " & vbCrLf
             varQuery &= " Begin " & vbCrLf
             varQuery &= " Begin Transaction " & vbCrLf
-            varQuery &= " exec('insert into ' + @pLotteryTblNm + '(Acno,FromDate,ToDate,GenerateDate,MinBalance,TotalUnits,TicketNumber,AmountPerUnit,"
-            varQuery &= "CurrencyForAmtPerUnit,ConvRateForUnitCCy,ConvRateForAcnoCCy,IsPrinted,Status,Operator,D1000,D100)values(' + @tmpAcno + ',''' + @pFromTrnDate + ''',''' + @pToTrnDate + ''',''' + @pWorkingDate + ''',' + @tmpClBal + ',' + @tmpnoofunits + ',' + @tmpAutoNo + ',' + @tmpamountperunit + ',''' + @tmpcurrencyforamtperunit + ''',0,0,0,0,0,1,' + @tmpnoof100units +')') " & vbCrLf
+            varQuery &= " select @tmpSql='insert into ' + @pLotteryTblNm + '(Acno,FromDate,ToDate,GenerateDate,MinBalance,TotalUnits,TicketNumber,AmountPerUnit,"
+            varQuery &= "CurrencyForAmtPerUnit,ConvRateForUnitCCy,ConvRateForAcnoCCy,IsPrinted,Status,Operator,D1000,D100)values(' + cast(@tmpAcno as varchar(20)) + ',''' + convert(varchar(23),@pFromTrnDate,126) + ''',''' + convert(varchar(23),@pToTrnDate,126) + ''',''' + convert(varchar(23),@pWorkingDate,126) + ''',' + cast(@tmpClBal as varchar(20)) + ',' + cast(@tmpnoofunits as varchar(12)) + ',' + cast(@tmpAutoNo as varchar(12)) + ',' + cast(@tmpamountperunit as varchar(20)) + ',''' + @tmpcurrencyforamtperunit + ''',0,0,0,0,0,1,' + cast(@tmpnoof100units as varchar(12)) + ')' " & vbCrLf
+            varQuery &= " exec(@tmpSql) " & vbCrLf
 
             varQuery &= " select @tmpCounter=@tmpCounter+1 " & vbCrLf
+            varQuery &= " select @tmpAutoNo=@tmpAutoNo+1 " & vbCrLf
             varQuery &= " Commit Transaction " & vbCrLf
             varQuery &= " End " & vbCrLf
             varQuery &= " End " & vbCrLf
