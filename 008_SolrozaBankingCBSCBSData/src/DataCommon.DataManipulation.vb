@@ -67,6 +67,12 @@ Partial Public Class DataCommon
         Finally
             blnUseReportingServer = False
             If pCloseConn Then cnClose()
+            If Not rsData Is Nothing Then
+                If Not rsData.SelectCommand Is Nothing Then
+                    rsData.SelectCommand.Dispose()
+                End If
+                rsData.Dispose()
+            End If
             rsData = Nothing
         End Try
     End Function
