@@ -864,9 +864,10 @@ Partial Public Class DataCommon
 
             objDA = GetDataAdapter(strSQL)
             ' Fill adds to any rows already in a table passed by reference. The name is set
-            ' afterwards, so the default "" clears any earlier name.
+            ' afterwards, so the default "" clears any earlier name, except on a table that
+            ' belongs to a DataSet, which keeps its name.
             objDA.Fill(dtTable)
-            dtTable.TableName = TableName
+            If TableName <> "" OrElse dtTable.DataSet Is Nothing Then dtTable.TableName = TableName
             Return dtTable
         Catch ex As Exception
 
