@@ -174,23 +174,23 @@ Partial Public Class dDCBTdStatement
                                     opINDIVIDUAL = 0
                                     .Item("Descr") = "Balance At The End Of The Month"
                                     If VB.Val(dt.Rows(0)("map1")) > 0 Then
-                                        .Item("NoAcClosingAGENST") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map1")), mdFDate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map1")), mdFDate))
+                                        .Item("NoAcClosingAGENST") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map1")), mtxtdate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map1")), mtxtdate))
                                     End If
-                                    .Item("CLBalanceAGENST") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map1").ToString), mdFDate, mbrCode)
+                                    .Item("CLBalanceAGENST") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map1").ToString), mtxtdate, mbrCode)
                                     opAGENST = CDbl(dt.Rows(0)("map1"))
                                     If VB.Val(dt.Rows(0)("map2")) > 0 Then
-                                        .Item("NoAcClosingOTHERCOOP") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map2")), mdFDate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map2")), mdFDate))
+                                        .Item("NoAcClosingOTHERCOOP") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map2")), mtxtdate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map2")), mtxtdate))
                                     End If
-                                    .Item("CLBalanceOTHERCOOP") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map2").ToString), mdFDate, mbrCode)
+                                    .Item("CLBalanceOTHERCOOP") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map2").ToString), mtxtdate, mbrCode)
                                     opOTHERCOOP = CDbl(dt.Rows(0)("map2"))
                                     If VB.Val(dt.Rows(0)("map3")) > 0 Then
-                                        .Item("NoAcClosingINSTITUTION") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map3")), mdFDate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map3")), mdFDate))
+                                        .Item("NoAcClosingINSTITUTION") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map3")), mtxtdate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map3")), mtxtdate))
                                     End If
-                                    .Item("CLBalanceINSTITUTION") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map3").ToString), mdFDate, mbrCode)
+                                    .Item("CLBalanceINSTITUTION") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map3").ToString), mtxtdate, mbrCode)
                                     If VB.Val(dt.Rows(0)("map4")) > 0 Then
-                                        .Item("NoAcClosingINDIVIDUAL") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map4")), mdFDate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map4")), mdFDate))
+                                        .Item("NoAcClosingINDIVIDUAL") = VB.IIf(NoAcClosing(CDbl(dt.Rows(0)("map4")), mtxtdate) = 0, 0, NoAcClosing(CDbl(dt.Rows(0)("map4")), mtxtdate))
                                     End If
-                                    .Item("CLBalanceINDIVIDUAL") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map4").ToString), mdFDate, mbrCode)
+                                    .Item("CLBalanceINDIVIDUAL") = dBall.GetClosingBalForTheGivenDate(CDbl(dt.Rows(0)("map4").ToString), mtxtdate, mbrCode)
                                     opINSTITUTSTION = CDbl(dt.Rows(0)("map4"))
 
                                 End If
@@ -239,7 +239,7 @@ Partial Public Class dDCBTdStatement
     End Function
 
     ''' <summary>
-    ''' Runs the same count as NoAcOpening, with the same cutoff date mdFDate.
+    ''' Runs the same count as NoAcOpening, up to the date passed (checkDepositReport passes the period end).
     ''' </summary>
     Private Function NoAcClosing(ByVal map As Double, ByVal mdFDate As Date) As Integer
         Dim dt As DataTable = New DataTable
@@ -270,7 +270,7 @@ Partial Public Class dDCBTdStatement
     ''' </summary>
     Private Function receivedBal(ByVal map As Double, ByVal mdFDate As Date, ByVal mDate As Date) As Object
         Dim dtRecodBalance As DataTable = New DataTable
-        dtRecodBalance = OpenDataTable("select sum(amount) from monthlytransactions where acno = " & map & " and trndate >= '" & mdFDate & "' and trndate <= '" & mDate.ToString(SQLDATEFORMAT(False)) & "' and status <> 1 and authorised = 1 and Type < 26 and crdr < 4", "", True)
+        dtRecodBalance = OpenDataTable("select sum(amount) from monthlytransactions where acno = " & map & " and trndate >= '" & mdFDate.ToString(SQLDATEFORMAT(False)) & "' and trndate <= '" & mDate.ToString(SQLDATEFORMAT(False)) & "' and status <> 1 and authorised = 1 and Type < 26 and crdr < 4", "", True)
         receivedBal = dtRecodBalance.Rows(0).Item(0)
     End Function
 
@@ -280,7 +280,7 @@ Partial Public Class dDCBTdStatement
     ''' </summary>
     Private Function withdrawalBal(ByVal map As Double, ByVal mdFDate As Date, ByVal mDate As Date) As Object
         Dim dtwithdraw As DataTable = New DataTable
-        dtwithdraw = OpenDataTable("select sum(amount) from monthlytransactions where acno = " & map & " and trndate >= '" & mdFDate & "' and trndate <= '" & mDate.ToString(SQLDATEFORMAT(False)) & "' and status <> 1 and authorised = 1 and Type < 26 and crdr > 3", "", True)
+        dtwithdraw = OpenDataTable("select sum(amount) from monthlytransactions where acno = " & map & " and trndate >= '" & mdFDate.ToString(SQLDATEFORMAT(False)) & "' and trndate <= '" & mDate.ToString(SQLDATEFORMAT(False)) & "' and status <> 1 and authorised = 1 and Type < 26 and crdr > 3", "", True)
         withdrawalBal = dtwithdraw.Rows(0).Item(0)
     End Function
 
