@@ -192,8 +192,8 @@ Public Class dCMSCollAgentMapping
             ' Returns one row per unauthorised batch. TotalAc counts the accounts in that batch,
             ' and deleted mappings (status 9) are not counted.
             sQuery = "select A.BatchId,Count(A.BatchId) as TotalAc, A.CollectionAgentCode as CollAgent,C.Name as AgentName, U.Alphacode as Opr, A.EntryNode " & _
-                " from CMSCollAgentMst M, Customer C, CMSCollAgentMapping A left outer join Users U on A.Operator=U.Code " & whereClause & _
-                " where C.Code = M.CustomerNumber And M.CollectionAgentCode = A.CollectionAgentCode  and " + Me.GetIsNullForSQL + "(A.Authorised,0) = 0 " & _
+                " from CMSCollAgentMst M, Customer C, CMSCollAgentMapping A left outer join Users U on A.Operator=U.Code " & _
+                " where C.Code = M.CustomerNumber And M.CollectionAgentCode = A.CollectionAgentCode  and " + Me.GetIsNullForSQL + "(A.Authorised,0) = 0 " & whereClause & _
                 "and " + Me.GetIsNullForSQL + "(a.status,0) <> 9  Group by A.BatchId, A.EntryNode,A.CollectionAgentCode,C.Name,U.Alphacode Order by A.BatchId"
             GetUnAuthoMappingList = Me.OpenDataTable(sQuery, "", True)
         Catch ex As Exception
