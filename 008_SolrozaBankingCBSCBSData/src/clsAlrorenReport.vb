@@ -329,7 +329,7 @@ AtEnd:
                             " a.openingdate,a.status,t.basetype,t.alphacode" & _
                             " from accounts a,accounttype t " & _
                             " where a.actype = t.code and a.actype in (" & SafeCodeList(mAcType) & ") and a.status <> 9 " & _
-                            " and openingdate <= '" & GetDateStringForSQL(mFromDate, False) & "'"
+                            " and openingdate <= '" & GetDateStringForSQL(mDate, False) & "'"
             m_Dt = Me.OpenDataTable(strQuery, m_Dt, "", True)
 
             Dim dtFyTrn As New DataTable
@@ -366,12 +366,12 @@ AtEnd:
                     ' only when it is above zero and store 0 otherwise.
                     rowType.Item("SanctionLimit") = dtFyTrn.Rows(0).Item("Payment")
 
-                    If dtFyTrn.Rows(0).Item("Payment") > 0 Then
+                    If Not IsDBNull(dtFyTrn.Rows(0).Item("Payment")) AndAlso dtFyTrn.Rows(0).Item("Payment") > 0 Then
                         rowType.Item("Debit") = dtFyTrn.Rows(0).Item("Payment")
                     Else
                         rowType.Item("Debit") = 0
                     End If
-                    If dtFyTrn.Rows(0).Item("Receipt") > 0 Then
+                    If Not IsDBNull(dtFyTrn.Rows(0).Item("Receipt")) AndAlso dtFyTrn.Rows(0).Item("Receipt") > 0 Then
                         rowType.Item("Credit") = dtFyTrn.Rows(0).Item("Receipt")
                     Else
                         rowType.Item("Credit") = 0
