@@ -82,7 +82,7 @@ Public Class clsSqlServer
             Case clsSqlParser.InOutJoinEnum.OuterJoin
                 InnerOuterJoin = "*= " & mFieldName & " "
             Case clsSqlParser.InOutJoinEnum.InnerJoin
-                InnerOuterJoin = "=* " & mFieldName & " "
+                InnerOuterJoin = "= " & mFieldName & " "
 
             Case Else
                 InnerOuterJoin = ""
