@@ -82,9 +82,9 @@ Public Class clsOracle
 
         Select Case DatePart
             Case "D"
-                ' This gives mDtFldName1 minus mDtFldName2. mDtFldName2 must be text in
+                ' This gives mDtFldName2 minus mDtFldName1. mDtFldName2 must be text in
                 ' 'DD-MON-YYYY' form.
-                DateDiff = " to_char((" & mDtFldName1 & "-to_date(" & mDtFldName2 & ",'DD-MON-YYYY')),'999999')"
+                DateDiff = " to_char((to_date(" & mDtFldName2 & ",'DD-MON-YYYY')-" & mDtFldName1 & "),'999999')"
             Case "M"
                 DateDiff = "to_char(months_between(" & mDtFldName2 & "," & mDtFldName1 & "),'999999')"
             Case "Y"
