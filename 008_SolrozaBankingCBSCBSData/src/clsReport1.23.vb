@@ -320,7 +320,7 @@ Partial Public Class ClsReport1
                     ' The left outer join keeps deposits with no matching agent. Non-daily queries
                     ' return a constant agent of 0 and an empty agent name, so the template always
                     ' finds both columns.
-                    lStrSql = lStrSql & " ,d.interestrate, d.agent, dailyagent.agentname from depositmaster d left outer join DailyAgent on DailyAgent.code = Depositmaster.agent,accounts ac,users op,users sp, accounttype a  "
+                    lStrSql = lStrSql & " ,d.interestrate, d.agent, dailyagent.agentname from depositmaster d left outer join DailyAgent on DailyAgent.code = d.agent,accounts ac,users op,users sp, accounttype a  "
                 Else
                 lStrSql = lStrSql & " ,d.interestrate, 0 agent, '' as AgentName from depositmaster d,accounts ac,users op,users sp, accounttype a  "
                 End If
