@@ -141,6 +141,14 @@ Partial Public Class ClsReport1
                 AddToLog("GetNreReport", strsql)
                 dtOp = OpenDataTable(strsql)
                 rowInsert("InFlow1Above") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
+                strsql = "select " & GetIsNullForSQL() & "(sum(interestamount),0)/100000 from depositmaster " _
+                                   & " where ((depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
+                                   & " and closingdate >='" & GetDateStringForSQL(mStDate) & "' and closingdate <='" & GetDateStringForSQL(mEnDate) & "') " _
+                                   & " or (depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
+                                   & " and (closingdate >='" & GetDateStringForSQL(mEnDate) & "' or closingdate is null))) " _
+                                   & " and (" & GetIsNullForSQL() & "(status,0)=1 or " & GetIsNullForSQL() & "(status,0)=9) " _
+                                   & " and country = " & rowBal.Item("Code") & strOpeningbal
+                AddToLog("GetNreReport", strsql)
                 dtOp = OpenDataTable(strsql)
 
                 rowInsert("IntCredit6Less") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
@@ -160,7 +168,7 @@ Partial Public Class ClsReport1
                 rowInsert("IntCredit1Above") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
 
                 'Other Credit
-                strsql = "select " & GetIsNullForSQL() & "(sum(nd.depositamount),0)-" & GetIsNullForSQL() & "(sum(od.depositamount),0) " _
+                strsql = "select (" & GetIsNullForSQL() & "(sum(nd.depositamount),0)-" & GetIsNullForSQL() & "(sum(od.depositamount),0)) " _
                         & "/100000 from depositmaster nd,depositmaster od " _
                         & " Where nd.oldacno = od.acno And nd.olddepositnumber = od.DepositNumber " _
                         & " and nd.depositdate >='" & GetDateStringForSQL(mStDate) & "' and nd.depositdate <='" & GetDateStringForSQL(mEnDate) & "' and " & GetIsNullForSQL() & "(od.status,0) =9 " _
@@ -171,7 +179,7 @@ Partial Public Class ClsReport1
                 rowInsert("OtherCredit6Less") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
 
                 'Other Credit
-                strsql = "select " & GetIsNullForSQL() & "(sum(nd.depositamount),0)-" & GetIsNullForSQL() & "(sum(od.depositamount),0) " _
+                strsql = "select (" & GetIsNullForSQL() & "(sum(nd.depositamount),0)-" & GetIsNullForSQL() & "(sum(od.depositamount),0)) " _
                         & "/100000 from depositmaster nd,depositmaster od " _
                         & " Where nd.oldacno = od.acno And nd.olddepositnumber = od.DepositNumber " _
                         & " and nd.depositdate >='" & GetDateStringForSQL(mStDate) & "' and nd.depositdate <='" & GetDateStringForSQL(mEnDate) & "' and " & GetIsNullForSQL() & "(od.status,0) =9 " _
