@@ -153,7 +153,9 @@ Partial Public Class ClsReport1
                          " left outer join accounts Ac on ac.Acno=am.DrServiceChgAcno " & _
                          "  left outer join accountmaster Nam on ac.Acno=Nam.Acno " & _
                          " where A.acno = am.acno And A.actype = b.code And A.CurrencyCode = b.CurrencyCode " & _
-                         " and am.acno = A.acno and (" & GetIsNullForSQL() & "(A.status,0) <> 9 or A.status is null) and A.basetype in(4,5)  and  am.DrServiceChgAcno is not null "
+                         " and am.acno = A.acno and (" & GetIsNullForSQL() & "(A.status,0) <> 9 or A.status is null) and A.basetype in(4,5)  and  am.DrServiceChgAcno is not null " & _
+                         " and A.acno between " & mStartAcNo & " and " & mEndAcNo & " "
+            If mbranchcode <> HOBRANCHCODE Then sSqlReport = sSqlReport & " and A.branchcode = " & mbranchcode
 
             DtReport = OpenDataTable(sSqlReport, "", True)
             Call AddToLog("getRefAccountBalance", sSqlReport)
@@ -164,9 +166,9 @@ Partial Public Class ClsReport1
                 If clsReport.GetReport(10170, EnumClass.RptFileTypeEnum.ReportFile, True) Then
                     ' Header labels are set inside an empty catch. A report file that lacks one of
                     ' these objects still comes back with blndata True, just without that text.
+                    clsReport.m_Report.Database.Tables(0).SetDataSource(DtReport)
                     Try
                         With clsReport.m_Report
-                            .Database.Tables(0).SetDataSource(DtReport)
                             CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                             CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtRepTitle"), TextObject).Text = RepTitle
                             CType(.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("UserId"), TextObject).Text = "User ID : " & userid & " / " & terminalid
