@@ -275,12 +275,16 @@ Partial Public Class ClsReport2
                 strDupQuery = strDupQuery & " and " & GetIsNullForSQL() & "(a.status,0)=0 and b.dupinstrumentstatus " & _
                                     "=1 and d.isduplicateauthorised =1 and b.printstatus =1 " & StrTrans & brCode & strBrCode
 
-                BrSqlDuplicate = strRemPrio & " from dailytransactions a, trnremitdetails b,branchmaster c,users opr, users spr, remittransaction d " & strDupQuery
+                If CDate(mStartDate) <> mWorkingDate Then
+                    BrSqlDuplicate = strRemPrio & " from monthlytransactions a, trnremitdetails b,branchmaster c,users opr, users spr, remittransaction d " & strDupQuery
+                End If
 
 
                 If Not (CDate(mStartDate) = mWorkingDate) And CDate(mEndDate) = mWorkingDate Then
                     BrSqlDuplicate = BrSqlDuplicate & " Union All "
-                    BrSqlDuplicate = BrSqlDuplicate & strRemPrio & " from monthlytransactions a, trnremitdetails b,branchmaster c,users opr, users spr, remittransaction d " & strDupQuery
+                End If
+                If CDate(mEndDate) = mWorkingDate Then
+                    BrSqlDuplicate = BrSqlDuplicate & strRemPrio & " from dailytransactions a, trnremitdetails b,branchmaster c,users opr, users spr, remittransaction d " & strDupQuery
                 End If
 
             ElseIf mOptType = 2 Or mOptType = 3 Then
@@ -324,6 +328,8 @@ Partial Public Class ClsReport2
                     dTable = OpenDataTable(strSQl, "", True)
                     If dTable.Rows.Count <= 0 Then
                         blndata = False
+                        clsReportObj.m_Report.Close()
+                        clsReportObj.m_Report.Dispose()
                         GetDdLedger = Nothing
                         Exit Function
                     End If
@@ -375,6 +381,8 @@ Partial Public Class ClsReport2
                     dTable = OpenDataTable(strSQl, "", True)
                     If dTable.Rows.Count <= 0 Then
                         blndata = False
+                        clsReportObj.m_Report.Close()
+                        clsReportObj.m_Report.Dispose()
                         GetDdLedger = Nothing
                         Exit Function
                     End If
