@@ -43,11 +43,11 @@ Partial Public Class ClsReport2
             If UCase(pCurrencyCode) <> "ALL" And UCase(pCurrencyCode) <> "" Then CurCode = " and UPPER(at.currencycode)='" & pCurrencyCode.ToUpper().Replace("'", "''") & "'"
 
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' Oracle gets a real table named from the 12-hour time plus a random 0-999, e.g.
-                ' 02:30:25 and Rnd 0.427 give tmpAcView023025427. Dropping first clears a leftover
-                ' table of the same name.
-                CurdayTdview = "tmpAcView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
-                CurdayGLview = "tmpGLView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
+                ' Oracle gets a real table named from the first 20 hex digits of a new GUID, so
+                ' the name stays within 30 characters. Dropping first clears a leftover table of
+                ' the same name.
+                CurdayTdview = "tmpAcView" & Guid.NewGuid().ToString("N").Substring(0, 20)
+                CurdayGLview = "tmpGLView" & Guid.NewGuid().ToString("N").Substring(0, 20)
                 DropTableExist(CurdayTdview, True)
                 DropTableExist(CurdayGLview, True)
             Else
