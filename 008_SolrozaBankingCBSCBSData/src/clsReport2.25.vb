@@ -160,7 +160,7 @@ Partial Public Class ClsReport2
                     strSql = strSql & " as clearbalance, 0 as accumulatedint,  0 as pendingclg, c.code,c.alphacode,c.accountname,' ' as crdr,c.code as accode,  '' as s1,'' as s2,0 as drpower, 0 as limitamt ,s.BranchCode  " _
                     & "from accounts s,depositmaster a,accounttype c,customer cu left outer join " & GetSubQueryForLang("category", strlang) & " on cu.category = Category.Code  " _
                     & "Where s.acno = a.acno And s.AcType = c.Code and UPPER(s.CurrencyCode) = UPPER(c.CurrencyCode)  and " & GetIsNullForSQL() & "(s.status,0) <>9 and (" & GetIsNullForSQL() & _
-                    "(a.status,0)<>9 or (" & GetIsNullForSQL() & "(a.status,0)=9 and a.closingdate between '" & GetDateStringForSQL(DateAdd(DateInterval.Day, 1, mOpenDate), False) & "' and '" & _
+                    "(a.status,0)<>9 or (" & GetIsNullForSQL() & "(a.status,0)=9 and a.closingdate between '" & GetDateStringForSQL(DateAdd(DateInterval.Day, 1, If(IsDate(mOpenDate), mOpenDate, mWorkingDate)), False) & "' and '" & _
                     GetDateStringForSQL(mWorkingDate, False) & "')) and s.basetype =6  and a.scheme = c.code and s.acno between " & mSacno & " and " & mEacno & _
                     " and s.CustomerNumber = cu.code  " & strConst & " "
 
@@ -206,9 +206,8 @@ Partial Public Class ClsReport2
                 ' every later assignment in this block, including the DepRep formula.
                 Try
                     CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtbankname"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-                    ' CDate fails when mOpenDate is not a date. That skips the user, time,
-                    ' account-range and DepRep fields that follow.
-                    CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Balance Wise Report For Date : " & CDate(mOpenDate).ToString("dd/MM/yyyy") & " And As On Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "  "
+                    ' When mOpenDate is not a date, the working date is shown in its place.
+                    CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Balance Wise Report For Date : " & If(IsDate(mOpenDate), CDate(mOpenDate).ToString("dd/MM/yyyy"), mWorkingDate.ToString("dd/MM/yyyy")) & " And As On Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "  "
                     CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & userid & " / " & terminalid
                     CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & Today.ToString("dd/MM/yyyy") & "Time : " & Now.ToString("HH:mm")
                     CType(mReportClass.m_Report.ReportDefinition.Sections(1).ReportObjects("txtacno"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "A/c No Between " & mSacno & " To " & mEacno
