@@ -70,6 +70,9 @@ Partial Public Class ClsReport2
                 Catch ex As Exception
 
                 End Try
+            Else
+                blnData = False
+                Exit Function
             End If
             blnData = True
 
@@ -100,6 +103,9 @@ Partial Public Class ClsReport2
                 Catch ex As Exception
 
                 End Try
+            Else
+                blnData = False
+                Exit Function
             End If
 
             blnData = True
