@@ -397,7 +397,7 @@ Partial Public Class ClsReport2
                                          & " accounts d, users u, users u1 Where UPPER(b.CurrencyCode) = UPPER(d.CurrencyCode) and b.Code =  d.Actype" _
                                          & " and a.acno = d.acno And a.DepositNumber = mt.DepositNumber And a.acno = mt.acno  and a.scheme = b.code and d.customernumber =c.code and mt.operator = u.code and mt.supervisor = u1.code " _
                                          & " and mt.crdr >3 and mt.type <25 and " & GetIsNullForSQL() & "(mt.status,0)=0  and a.acno between " & mdblStAcNo & " and " & mdblEndAcNo & " and mt.trndate between '" & GetDateStringForSQL(mvrstDepostiDate, False) & "' and '" & GetDateStringForSQL(mvrEndDepositDate, False) & "' " _
-                                         & " and a.overduedate between '" & GetDateStringForSQL(mvrstDepostiDate, False) & "' and '" & GetDateStringForSQL(mvrEndDepositDate, False) & "' "
+                                         & " and a.overduedate between '" & GetDateStringForSQL(mvrstDepostiDate, False) & "' and '" & GetDateStringForSQL(mvrEndDepositDate, False) & "' " & branch_code & strBankNature
                         If mCurrencyCode <> "" Then
                             bankCondition = bankCondition & " and UPPER(b.currencycode) ='" & mCurrencyCode.ToUpper.Replace("'", "''") & "' "
                         End If
@@ -813,8 +813,8 @@ Partial Public Class ClsReport2
                             CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Deposit Pre-Matured During the period " & mvrstDepostiDate.ToString("dd/MM/yyyy") & " To " & mvrEndDepositDate.ToString("dd/MM/yyyy") & " Matured Between Period " & mvrStMatureDate.ToString("dd/MM/yyyy") & " To " & mvrEndMatureDate.ToString("dd/MM/yyyy") & ", Taken As On " & mWorkingDate.ToString("dd/MM/yyyy")
                             CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("Text1"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Pre-Mat Dt."
                             CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("text3"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Pre-Mat Amt"
-                        ElseIf mintExceptionRep = 16 Then
-                            CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Deposit Part Withdrawal During the period " & mvrstDepostiDate.ToString("dd/MM/yyyy") & " To " & mvrEndDepositDate.ToString("dd/MM/yyyy") & " Matured Between Period " & mvrStMatureDate.ToString("dd/MM/yyyy") & " To " & mvrEndMatureDate.ToString("dd/MM/yyyy") & ", Taken As On " & mWorkingDate.ToString("dd/MM/yyyy")
+                        ElseIf mintExceptionRep = 11 Then
+                            CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Deposit Part Withdrawal During the period " & mvrstDepostiDate.ToString("dd/MM/yyyy") & " To " & mvrEndDepositDate.ToString("dd/MM/yyyy") & " Matured Between Period " & mvrStMatureDate.ToString("dd/MM/yyyy") & " To " & mvrEndMatureDate.ToString("dd/MM/yyyy") & ", Taken As On " & mWorkingDate.ToString("dd/MM/yyyy")
                             CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("Text1"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Part With Dt."
                             CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(1).ReportObjects("text3"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Part With Amt"
                         End If
