@@ -137,11 +137,11 @@ Partial Public Class ClsReport2
                                          "e.respin,b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                                         "b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, " & _
                                          "0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                                         " (select NVL(rate1, 0) from intratemaster d where d.acno = c.acno and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate1, " & _
-                                         " (select NVL(rate2, 0) from intratemaster d where d.acno = c.acno and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate2, " & _
-                                         " (select NVL(rate3, 0) from intratemaster d where d.acno = c.acno and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate3, " & _
-                                         " (select NVL(rate4, 0) from intratemaster d where d.acno = c.acno and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate4, " & _
-                                         " (select NVL(rate5, 0) from intratemaster d where d.acno = c.acno and d.endingdate = (b.startingdate-1) and rownum < 2) " & _
+                                         " (select NVL(rate1, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate1, " & _
+                                         " (select NVL(rate2, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate2, " & _
+                                         " (select NVL(rate3, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate3, " & _
+                                         " (select NVL(rate4, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = (b.startingdate-1) and rownum < 2) as oldrate4, " & _
+                                         " (select NVL(rate5, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = (b.startingdate-1) and rownum < 2) " & _
                                              " as oldrate5, 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, b.StartingDate , b.EndingDate, " & _
                                              " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq,at.CurrencyCode,at.AlphaCode "
                     Else
@@ -149,11 +149,11 @@ Partial Public Class ClsReport2
                                         "e.respin,b.rate1 as newRate1,b.rate2 as newRate2,b.rate3 as newRate3, " & _
                                         "b.rate4 as newRate4,b.rate5 as newRate5,0 as newRate6,0 as newRate7, " & _
                                         "0 as newRate8,0 as newRate9,0 as newRate10, " & _
-                                        " (select  top 1 ISNULL(rate1, 0) from intratemaster d where d.acno = c.acno and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate1, " & _
-                                        " (select  top 1 ISNULL(rate2, 0) from intratemaster d where d.acno = c.acno and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate2, " & _
-                                        " (select top 1 ISNULL(rate3, 0) from intratemaster d where d.acno = c.acno and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate3, " & _
-                                        " (select top 1 ISNULL(rate4, 0) from intratemaster d where d.acno = c.acno and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate4, " & _
-                                        " (select top 1 ISNULL(rate5, 0) from intratemaster d where d.acno = c.acno and d.endingdate = dateadd(Day, -1, b.startingdate)) " & _
+                                        " (select  top 1 ISNULL(rate1, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate1, " & _
+                                        " (select  top 1 ISNULL(rate2, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate2, " & _
+                                        " (select top 1 ISNULL(rate3, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate3, " & _
+                                        " (select top 1 ISNULL(rate4, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = dateadd(Day, -1, b.startingdate)) as oldrate4, " & _
+                                        " (select top 1 ISNULL(rate5, 0) from intratemaster d where d.acno = c.acno and d.ratetype = b.ratetype and d.endingdate = dateadd(Day, -1, b.startingdate)) " & _
                                             " as oldrate5, 0 as oldrate6,0 as oldrate7,0 as oldrate8,0 as oldrate9, 0 as oldrate10, b.StartingDate , b.EndingDate, " & _
                                             " 0 as crpattern, b.ratetype as drpattern, 0 as plrpattern, 0 as fldsiq,at.CurrencyCode,at.AlphaCode "
                     End If
@@ -303,6 +303,7 @@ Partial Public Class ClsReport2
             If rsTemp.Rows.Count <= 0 Then
                 blndata = False
                 GetIntRateChange = Nothing
+                CloseRateChangeReport(objclscallreport)
                 GoTo PROC_EXIT
             End If
 
@@ -366,6 +367,7 @@ Partial Public Class ClsReport2
             rsTemp = Nothing
             objclscallreport = Nothing
         Catch hXPr
+            CloseRateChangeReport(objclscallreport)
             Throw LANVOVEXError(hXPr, "GetIntRateChange", g_modName, True)
         End Try
 PROC_EXIT:
@@ -474,6 +476,16 @@ PROC_EXIT:
 PROC_EXIT:
 
     End Function
+
+    Private Sub CloseRateChangeReport(ByVal objReport As clsCallReport)
+        If objReport Is Nothing OrElse objReport.m_Report Is Nothing Then Exit Sub
+        Try
+            objReport.m_Report.Close()
+        Catch
+        End Try
+        objReport.m_Report.Dispose()
+        objReport.m_Report = Nothing
+    End Sub
 #End Region
 
 End Class
