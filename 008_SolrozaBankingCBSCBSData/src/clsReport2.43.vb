@@ -24,7 +24,7 @@ Partial Public Class ClsReport2
         Try
 
             ' A range that starts on the working date reads DailyTransactions; any other start
-            ' date reads monthlytransactions. Only the start date is compared, so the end date
+            ' date reads monthlytransactions together with DailyTransactions. Only the start date is compared, so the end date
             ' never changes which table is read.
             If pWDt = dtpStDate Then
                 strTbl = "DailyTransactions"
@@ -53,9 +53,24 @@ Partial Public Class ClsReport2
                 strsql = strsql & " and a.acno between " & dblStAcNo & " and " & dblEnAcNo
                 strsql = strsql & " and m.trndate between '" & GetDateStringForSQL(dtpStDate, False) & "' and '" & GetDateStringForSQL(dtpEnDate, False) & "' "
                 strsql = strsql & " and m.amount between " & dblStAmt & " and " & dblEnAmt
+
+                If strTbl.Trim.ToUpper = "MONTHLYTRANSACTIONS" Then
+                    strsql = strsql & " Union select m.auto, a.acno, a.name as acname, d.depositnumber, d.depositamount, d.depositdate, a.branchcode, a.currencycode, a.actype, at.alphacode, b.name as Branchname, m.amount, m.trndate from DailyTransactions m, accounts a, depositmaster d, branchmaster b, accounttype at where a.acno = d.acno And m.acno = d.acno And m.depositnumber = d.depositnumber and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode) and a.branchcode=b.code and UPPER(at.schemenature)='B' and at.basetype=6 "
+                    strsql = strsql & " and m.vouchertype=" & 72
+                    If pLoginBranch <> HOBRANCHCODE Then
+                        strsql = strsql & " and a.branchcode = " & pLoginBranch
+                    End If
+                    strsql = strsql & " and a.acno between " & dblStAcNo & " and " & dblEnAcNo
+                    strsql = strsql & " and m.trndate between '" & GetDateStringForSQL(dtpStDate, False) & "' and '" & GetDateStringForSQL(dtpEnDate, False) & "' "
+                    strsql = strsql & " and m.amount between " & dblStAmt & " and " & dblEnAmt
+                End If
                 ' The report receives rows already sorted by branch, type, currency and
                 ' account.
-                strsql += " order by a.BranchCode, a.actype, a.currencycode, a.acno, d.depositnumber, m.auto, m.trndate"
+                If DBType = DataBaseTypeEnum.Oracle Then
+                    strsql += " order by branchcode, actype, currencycode, acno, depositnumber, auto, trndate"
+                Else
+                    strsql += " order by a.BranchCode, a.actype, a.currencycode, a.acno, d.depositnumber, m.auto, m.trndate"
+                End If
 
                 AddToLog("GetBondInterestReport", strsql)
 
@@ -206,8 +221,8 @@ Err:
                 ' Closing is opening plus receipts minus payments, for example 1000 + 250 -
                 ' 100 = 1150. The grouping matches the detail query, so the subreport gets one
                 ' row per account.
-                strSQL1 = " select sum(a.OpeningBalance ) as OpeningBalance,  " + GetIsNullForSQL() + " (sum(case  when d.crdr < 4 then d.Amount end),0) RecAmt ,  " + GetIsNullForSQL() + "(sum(case  when d.crdr > 3 then d.Amount end),0) PayAmt ," & vbTab & "  " _
-                   & " ( " + GetIsNullForSQL() + "(SUM(a.openingBalance),0) + " + GetIsNullForSQL() + " (sum(case  when d.crdr < 4 then d.Amount end),0) - " _
+                strSQL1 = " select a.OpeningBalance as OpeningBalance,  " + GetIsNullForSQL() + " (sum(case  when d.crdr < 4 then d.Amount end),0) RecAmt ,  " + GetIsNullForSQL() + "(sum(case  when d.crdr > 3 then d.Amount end),0) PayAmt ," & vbTab & "  " _
+                   & " ( " + GetIsNullForSQL() + "(a.openingBalance,0) + " + GetIsNullForSQL() + " (sum(case  when d.crdr < 4 then d.Amount end),0) - " _
                    & "  " + GetIsNullForSQL() + "(sum(case  when d.crdr > 3 then d.Amount end),0) ) Closing " _
                    & " from BondControl b,Dailytransactions d,Accounts a " _
                    & " where b.RBIRecvGLAcno = d.Acno and b.RBIRecvGLAcno = a.acno and  d.acno = a.acno and " + GetIsNullForSQL() + "(a.Status,0) <> 9 and d.Status  = 0 and d.authorised = 1 " _
