@@ -130,7 +130,7 @@ Partial Public Class ClsReport2
             AddToLog("GetSinglePartyStatmentDataCenter", sSQL)
             rsBr = OpenDataTable(sSQL, "", True)
             strBrName = rsBr.Rows(0)("BranchName") & ""
-            strBrCity = rsBr.Rows(0)("City")
+            strBrCity = rsBr.Rows(0)("City") & ""
             strStdt = rsBr.Rows(0)("Status")
             If rsBr.Rows.Count > 0 Then
                 vCuTr = curOpBal
@@ -347,9 +347,9 @@ Partial Public Class ClsReport2
                         'FETCH PARTY ADDRESS
                         T10 = VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("resaddress1")), "", rsCustomer.Rows(0)("resaddress1")) & ", " & VB.vbNewLine & VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("resaddress2")), "", rsCustomer.Rows(0)("resaddress2") & ",") & VB.vbNewLine
                         '********** TO PRINTPINCODE IN ADDREESS ***********
-                        T10 = T10 & VB.Interaction.IIf(IsDBNull(Trim(rsCustomer.Rows(0)("resaddress3").ToString())), "", Trim(rsCustomer.Rows(0)("resaddress3").ToString()) + "," & VB.vbNewLine) & VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("rescity").ToString), "", rsCustomer.Rows(0)("rescity").ToString) & "-" & VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("respin").ToString), "", rsCustomer.Rows(0)("respin").ToString)
-                        ' Single quotes in the address are doubled.
-                        T10 = VB.Strings.Replace(T10, "'", "''")
+                        T10 = T10 & VB.Interaction.IIf(Trim(rsCustomer.Rows(0)("resaddress3").ToString()) = "", "", Trim(rsCustomer.Rows(0)("resaddress3").ToString()) + "," & VB.vbNewLine) & VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("rescity").ToString), "", rsCustomer.Rows(0)("rescity").ToString) & "-" & VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("respin").ToString), "", rsCustomer.Rows(0)("respin").ToString)
+                        ' Single quotes are doubled in the copy of the address used by the formula.
+                        Dim sAddrFormula As String = VB.Strings.Replace(T10, "'", "''")
                         CType(oDataCenterReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("custid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = rsCustomer.Rows(0)("code")
                         Try
                             CType(oDataCenterReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Emailid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = VB.Interaction.IIf(IsDBNull(rsCustomer.Rows(0)("EmailID")), "", rsCustomer.Rows(0)("EmailID"))
@@ -369,7 +369,7 @@ Partial Public Class ClsReport2
 
                         CType(oDataCenterReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("AlphaCodeBr"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "/ " & VB.Interaction.IIf(IsDBNull(rsBr.Rows(0)("AlphaCode")), "", rsBr.Rows(0)("AlphaCode"))
                         CType(oDataCenterReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Address1"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = T10
-                        oDataCenterReport.m_Report.DataDefinition.FormulaFields("Address").Text = getlinebreak(T10)
+                        oDataCenterReport.m_Report.DataDefinition.FormulaFields("Address").Text = getlinebreak(sAddrFormula)
                         CType(oDataCenterReport.m_Report.ReportDefinition.Areas("ReportFooterArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "For, " & sAr
                         CType(oDataCenterReport.m_Report.ReportDefinition.Areas("ReportFooterArea1").Sections(0).ReportObjects("txtBranch"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gBranchName
                     Else
