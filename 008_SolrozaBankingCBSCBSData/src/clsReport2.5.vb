@@ -114,7 +114,7 @@ Partial Public Class ClsReport2
                                 strCreate = "select acno,vouchernumber,trndate,currencyamount,crdr,particulars,status,currencycode, branchcode,Auto,actype,operator,supervisor,transactioncode,vouchertype,type "
                                 strCreate = strCreate & " into " & tmpTableName
                                 strCreate = strCreate & "  from MonthlyTrnView a where  "
-                                strCreate = strCreate & "  a.acno betWeen " & macno & " and " & Tacno
+                                strCreate = strCreate & IIf(Tacno = 0, "  a.acno = " & macno, "  a.acno betWeen " & macno & " and " & Tacno)
                                 strCreate = strCreate & "  and a.trndate between '" & GetDateStringForSQL(CDate(mstregdate), False) & "' and '" & GetDateStringForSQL(CDate(menregdate), False) & "'  "
                                 ' The copy already keeps only crdr up to 3, status null or 0, and
                                 ' vouchertype 2. The outer query still reapplies the status, date,
@@ -144,7 +144,7 @@ L1:
                                 tmpTableName = "tmpMothlyTrnV" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                                 strCreate = "create table " & tmpTableName & " as select acno,vouchernumber,trndate,currencyamount,crdr,particulars,status,currencycode, branchcode,Auto,actype,operator,supervisor,transactioncode,vouchertype,type"
                                 strCreate = strCreate & "  from MonthlyTrnView a where  "
-                                strCreate = strCreate & "  a.acno betWeen " & macno & " and " & Tacno
+                                strCreate = strCreate & IIf(Tacno = 0, "  a.acno = " & macno, "  a.acno betWeen " & macno & " and " & Tacno)
                                 strCreate = strCreate & "  and a.trndate between '" & GetDateStringForSQL(CDate(mstregdate), False) & "' and '" & GetDateStringForSQL(CDate(menregdate), False) & "'  "
                                 strCreate = strCreate & "  and a.crdr<=3  "
                                 strCreate = strCreate & "  and nvl(a.status,0)=0  "
@@ -153,7 +153,7 @@ L1:
                                 If Not (mbranchcode = HOBRANCHCODE) Then
                                     If progid = ProgIdEnum.prgidDDIssueRegChennai Then
                                         strCreate = strCreate & "  and a.branchcode =" & mbranchcode
-                                    Else
+                                    ElseIf printAllBranchDDs <> 1 Then
                                         If intbrsel = 2 And mopttype = 1 Then
                                             strCreate = strCreate & "  and a.transactioncode =" & mbranchcode
                                         Else
