@@ -229,6 +229,8 @@ Partial Public Class ClsReport2
                 CType(clsreports.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("Text14"), TextObject).Text = RepTitle
                 CType(clsreports.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("text13"), TextObject).Text = gStrRepHeader
                 CType(clsreports.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects.Item("text16"), TextObject).Text = pUserId & " / " & pTerminal
+            Else
+                Exit Function
             End If
             blnData = True
             Return clsreports.m_Report
@@ -284,6 +286,9 @@ Partial Public Class ClsReport2
                         " FROM Accounts a,AccountMaster b left outer join Remarks Re on b.Acno = Re.Acno and Re.Type = 7 WHERE a.AcNo=b.AcNo AND a.AcNo BETWEEN " & pFromAcNo & " AND " & pToAcNo & " AND a.AcType BETWEEN " & pFromAcType & " AND " & pToAcType & " AND a.BranchCode=" & mbranchcode & " and " & GetIsNullForSQL() & "(a.Status,0)<> 9  " & _
                         " AND a.AcNo IN (SELECT DISTINCT AcNo FROM LimitAccount l WHERE " & GetIsNullForSQL() & "(l.Status,0)<> 9 AND l.Authorised=0 " & _
                         " " & criteria & ")"
+            Else
+                blnData = False
+                Exit Function
             End If
             ' Logs the full statement text before it runs.
             AddToLog("GetInformationOfAdvanceOverDraftReport", Sql)
