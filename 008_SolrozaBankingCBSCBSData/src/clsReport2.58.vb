@@ -54,8 +54,8 @@ Partial Public Class ClsReport2
                             " and " & GetIsNullForSQL() & "(c.Authorised,0) = 0 and " & GetIsNullForSQL() & "(b.Status,0) <> 9  " & _
                             " and " & " " & GetIsNullForSQL() & "(b.Authorised,0) = 1  " & _
                             " and " & " c.Actype = a.Code " & _
-                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "b.SanctionDate - b.RenewalDate ", " datediff(dd,b.SanctionDate,b.RenewalDate)") & " >= 0 and " _
-                             & IIf(DBType = DataBaseTypeEnum.ORACLE, "b.SanctionDate - b.RenewalDate ", " datediff(dd,b.SanctionDate,b.RenewalDate)") & "<=12 and " & _
+                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "trunc(months_between(b.RenewalDate, b.SanctionDate)) ", " datediff(mm,b.SanctionDate,b.RenewalDate)") & " >= 0 and " _
+                             & IIf(DBType = DataBaseTypeEnum.ORACLE, "trunc(months_between(b.RenewalDate, b.SanctionDate)) ", " datediff(mm,b.SanctionDate,b.RenewalDate)") & "<=12 and " & _
                              "c.Acno >= " & StAcNo & " and " & _
                              "c.Acno <= " & EndAcNo & " and " & _
                              "c.BranchCode = " & BranchID & "  " & _
@@ -72,8 +72,8 @@ Partial Public Class ClsReport2
                              " and " & GetIsNullForSQL() & "(c.Authorised,0) = 0 and " & GetIsNullForSQL() & "(b.Status,0) <> 9  " & _
                              " and " & " " & GetIsNullForSQL() & "(b.Authorised,0) = 1  " & _
                              " and " & " c.Actype = a.Code " & _
-                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "b.SanctionDate - b.RenewalDate ", " datediff(dd,b.SanctionDate,b.RenewalDate)") & " >= 13 and " _
-                             & IIf(DBType = DataBaseTypeEnum.ORACLE, "b.SanctionDate - b.RenewalDate ", " datediff(dd,b.SanctionDate,b.RenewalDate)") & "<=60 and c.Acno >= " & StAcNo & " and " & _
+                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "trunc(months_between(b.RenewalDate, b.SanctionDate)) ", " datediff(mm,b.SanctionDate,b.RenewalDate)") & " >= 13 and " _
+                             & IIf(DBType = DataBaseTypeEnum.ORACLE, "trunc(months_between(b.RenewalDate, b.SanctionDate)) ", " datediff(mm,b.SanctionDate,b.RenewalDate)") & "<=60 and c.Acno >= " & StAcNo & " and " & _
                              "c.Acno <= " & EndAcNo & " and " & _
                              "c.BranchCode = " & BranchID & "   " & _
                              " group by a.alphaCode " & _
@@ -90,7 +90,7 @@ Partial Public Class ClsReport2
                              " and " & GetIsNullForSQL() & "(b.Status,0) <> 9  " & _
                              " and " & " " & GetIsNullForSQL() & "(b.Authorised,0) = 1  " & _
                              " and " & " c.Actype = a.Code " & _
-                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "b.SanctionDate - b.RenewalDate ", " datediff(dd,b.SanctionDate,b.RenewalDate)") & " >= 61 and " _
+                            " and " & IIf(DBType = DataBaseTypeEnum.ORACLE, "trunc(months_between(b.RenewalDate, b.SanctionDate)) ", " datediff(mm,b.SanctionDate,b.RenewalDate)") & " >= 61 and " _
                              & "c.Acno >= " & StAcNo & " and " & _
                              "c.Acno <= " & EndAcNo & " and " & _
                              "c.BranchCode = " & BranchID & "  " & _
@@ -118,9 +118,9 @@ Partial Public Class ClsReport2
                                  " from  accounttype a,loandetails b,Accounts c , AccountMaster am " & _
                                  " where c.acno  = am.acno and (c.Acno = b.AcNo And " & GetIsNullForSQL() & "(c.Status, 0) <> 9)  and " & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & _
                                  " and  c.Actype = a.Code and  " & GetIsNullForSQL() & "(b.NumberOfInst,0) * (case  " & _
-                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 4 when 360 then 5 " & _
+                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 6 when 360 then 12 " & _
                                  " else 0 end  ) >= 0 and  " & GetIsNullForSQL() & "(b.NumberOfInst,0) * (case  " & _
-                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 4 when 360 then 5 " & _
+                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 6 when 360 then 12 " & _
                                  " else 0 end  ) <= 12 and c.Acno >= " & StAcNo & "  and c.Acno <= " & EndAcNo & " and c.BranchCode = " & BranchID & " " & _
                                  " group by a.alphaCode  " & _
                                  " Union all " & _
@@ -133,9 +133,9 @@ Partial Public Class ClsReport2
                                  " from   accounttype a,loandetails b,Accounts c  , AccountMaster am " & _
                                  " where c.acno  = am.acno and c.Acno = b.AcNo and " & GetIsNullForSQL() & "(c.Status,0) <> 9  and " & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & _
                                  " and  c.Actype = a.Code and  " & GetIsNullForSQL() & "(b.NumberOfInst,0) * (case  " & _
-                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 4 when 360 then 5 " & _
+                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 6 when 360 then 12 " & _
                                  " else 0 end  ) >= 13 and  " & GetIsNullForSQL() & "(b.NumberOfInst,0) * (case  " & _
-                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 4 when 360 then 5 " & _
+                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 6 when 360 then 12 " & _
                                  " else 0 end  ) <= 60 and c.Acno >= " & StAcNo & " " & _
                                  " and c.Acno <= " & EndAcNo & " and c.BranchCode = " & BranchID & " " & _
                                  " group by a.alphaCode " & _
@@ -147,7 +147,7 @@ Partial Public Class ClsReport2
                                  " from   accounttype a,loandetails b,Accounts c , AccountMaster am " & _
                                  " where c.acno  = am.acno and c.Acno = b.AcNo and " & GetIsNullForSQL() & "(c.Status,0) <> 9  and " & GetIsNullForSQL() & "(c.Authorised,0) = 0  " & _
                                  " and  c.Actype = a.Code and  " & GetIsNullForSQL() & "(b.NumberOfInst,0) * (case  " & _
-                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 4 when 360 then 5 " & _
+                                 " " & GetIsNullForSQL() & "(b.InstFrequency,0) when  30 then 1 when 60 then 2 when 90 then 3 when 180 then 6 when 360 then 12 " & _
                                  " else 0 end  ) >= 61  and" & _
                                  " c.Acno >= " & StAcNo & " " & _
                                  " and c.Acno <= " & EndAcNo & " and c.BranchCode = " & BranchID & " " & _
@@ -297,7 +297,7 @@ Partial Public Class ClsReport2
                                         "from  Accounts a inner join accounttype ac on a.actype = ac.code " & _
                                         "and a.currencycode = ac.currencycode and a.basetype = ac.basetype " & _
                                          ",AccountMaster b ,LimitAccount c  ,Customer e" & _
-                                        " where(a.Acno = b.AcNo And b.AcNo = c.AcNo)  and " & GetIsNullForSQL() & "(a.status,0) <> 9  and " & _
+                                        " where(a.Acno = b.AcNo And b.AcNo = c.AcNo)  and " & _
                                                             "(" & GetIsNullForSQL() & "(a.status,0) <> 9 or (a.status=9 and a.closingdate>'" & GetDateStringForSQL(mDtpFor, False) & "')) and " & _
                                                             GetIsNullForSQL() & "(c.Status,0) <> 9 and a.BranchCode = " & mbranchcode & " and " & _
                                         " a.CustomerNumber = e.Code and " & GetIsNullForSQL() & "(e.status,0) <> 9 "
@@ -310,7 +310,7 @@ Partial Public Class ClsReport2
             End If
             ' This check runs before the negative-balance filter. If rows exist but none are
             ' negative, an empty table is bound and blnData is still True.
-            If da.Rows.Count = 0 Then
+            If da Is Nothing OrElse da.Rows.Count = 0 Then
                 blnData = False
                 Return Nothing
             End If
