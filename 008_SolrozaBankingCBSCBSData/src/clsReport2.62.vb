@@ -240,6 +240,9 @@ Partial Public Class ClsReport2
                     CType(objCallRep.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), TextObject).Text = userid & " / " & terminalid
                 Catch ex As Exception
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return objCallRep.m_Report
@@ -284,6 +287,9 @@ Partial Public Class ClsReport2
                     objCallRep.m_Report.Subreports.Item("SuiteFileSummary").Database.Tables(0).SetDataSource(dtbRep)
                 Catch ex As Exception
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return objCallRep.m_Report
