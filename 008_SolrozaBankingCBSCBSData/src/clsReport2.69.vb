@@ -12,8 +12,8 @@ Partial Public Class ClsReport2
 
     ''' <summary>
     ''' Builds the report of loan recovery against each staff member's allotted target for staff
-    ''' codes pFromUid to pToUID, both ends inclusive. Returns Nothing with blnData False when
-    ''' no rows are found.
+    ''' codes pFromUid to pToUID and account types pFAcType to pTAcType, both ends inclusive, in
+    ''' branch mbranchcode. Returns Nothing with blnData False when no rows are found.
     ''' </summary>
     Public Function GetRecoveryAgnstTarget(ByRef blnData As Boolean, ByVal pFAcType As Integer, ByVal pTAcType As Integer, ByVal pFromUid As Integer, _
                                            ByVal pToUID As Integer, ByVal mvarStDate As Date, ByVal mvarEnDate As Date, ByVal mworkingdate As Date, _
@@ -58,7 +58,8 @@ Partial Public Class ClsReport2
                             & mTrnMonthTable & " where status = 0 and crdr <4 and type <26 and trndate between '" _
                             & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "'  group by acno) a group by acno ) t " _
                             & " on t.acno=b.acno  ,users u where a.acno =r.acno and a.acno =b.acno and u.code = r.EmpCode  " _
-                            & " and u.code between " & pFromUid & " and " & pToUID
+                            & " and u.code between " & pFromUid & " and " & pToUID _
+                            & " and a.branchcode = " & mbranchcode & " and a.actype between " & pFAcType & " and " & pTAcType
                 Else
                     ' Only dailytransactions is read here. Unlike the branch above, the
                     ' t.acno=a.acno condition keeps only accounts that have recovery in the
@@ -68,7 +69,8 @@ Partial Public Class ClsReport2
                             & "(select acno,sum(Amount) as amount from   ( select acno,sum(amount) as Amount from dailytransactions where status = 0 and crdr <4 and type <26 and trndate between '" _
                             & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "'  group by acno) a group by acno ) t " _
                             & " on t.acno=b.acno ,users u where a.acno =r.acno and a.acno =b.acno and t.acno=a.acno and u.code = r.EmpCode  " _
-                            & " and u.code between " & pFromUid & " and " & pToUID
+                            & " and u.code between " & pFromUid & " and " & pToUID _
+                            & " and a.branchcode = " & mbranchcode & " and a.actype between " & pFAcType & " and " & pTAcType
                 End If
 
                 ' If GetReport fails, dt stays the empty table created above, so the row check
