@@ -280,7 +280,7 @@ Partial Public Class clsReport3
                 ' This mirrors the overdue count query with maturityamount summed in place of
                 ' counts.
                 sqlStr = "select sum(maturityamount) as tot, new =(select sum(maturityamount) from depositmaster  where IsNull(status,0) <> 9 and maturitydate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "'),  " _
-                       & "clos=(select sum(maturityamount) from depositmaster where  status = 9 and maturitydate < closingdate and  maturitydate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "')  " _
+                       & "clos=(select sum(maturityamount) from depositmaster where  status = 9 and maturitydate < closingdate and  closingdate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "')  " _
                        & "from depositmaster where IsNull(status,0) <> 9 " _
                        & "and maturitydate < '" & StDate.ToString(SQLDATEFORMAT(False)) & "' "
             End If
@@ -531,7 +531,7 @@ Partial Public Class clsReport3
             End If
 
 
-            sqlStr = " select count(*) loginfail from loginhistory  h,users u where u.code = h.userid and status = 0 and starttime > '" & GetDateStringForSQL(StDate, False) & "' and starttime < '" & GetDateStringForSQL(StDate, False) & "' "
+            sqlStr = " select count(*) loginfail from loginhistory  h,users u where u.code = h.userid and status = 0 and starttime >= '" & GetDateStringForSQL(StDate, False) & "' and starttime < '" & GetDateStringForSQL(StDate.AddDays(1), False) & "' "
             Call AddToLog(SUBNAME, sqlStr)
             dtBal = OpenDataTable(sqlStr, "", True)
             If Not IsNothing(dtBal) And dtBal.Rows.Count > 0 Then
@@ -926,7 +926,7 @@ Partial Public Class clsReport3
                     clsamt = clsamt + VB.Val(drTmp("Amt") & "")
                 Next
             End If
-            retVal = StringToRs(dtShow, mrtnString)
+            retVal = StringToRs(dtShow, mrtnString & setStrVal(clsamt, 14, 2))
 
             retVal = StringToRs(dtShow, "        ____________________________________________________________________________________________")
 
