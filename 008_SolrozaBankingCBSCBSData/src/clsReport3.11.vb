@@ -94,6 +94,8 @@ Partial Public Class clsReport3
                 ' Callers must check blndata before using the returned report.
                 If tmpdt.Rows.Count <= 0 Then
                     blndata = False
+                    clsRepObj1.m_Report.Close()
+                    clsRepObj1.m_Report.Dispose()
                     Return Nothing
                 Else
                     ' Only reached with at least one row, so the report never gets an empty source
