@@ -131,6 +131,8 @@ Partial Public Class clsReport3
                 Catch ex As Exception
                     Throw LANVOVEXError(ex, "GetNPACustList", g_modName, True)
                 End Try
+            Else
+                blndata = False : Return Nothing
             End If
             blndata = True
             Return objRepLayout.m_Report
