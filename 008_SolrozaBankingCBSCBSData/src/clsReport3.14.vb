@@ -49,17 +49,17 @@ Partial Public Class clsReport3
                     lToMonth = arrTo(0)
                     lToYr = arrTo(1)
 
-                    ' When both dates are in the same month and year, only that month's table
-                    ' is read, even if one of the dates is the working date.
-                    If lFromyear = lToYr And lFromMonth = lToMonth Then
+                    ' When both dates are in the same month and year and neither is the working
+                    ' date, only that month's table is read.
+                    If lFromyear = lToYr And lFromMonth = lToMonth And FromDate <> mworkingdate And ToDate <> mworkingdate Then
                         TableName = GetTrnMonthTableName(FromDate, True)
                         DDType = 1
                     End If
 
-                    ' This covers ranges that cross a year boundary with neither end on the
+                    ' This covers ranges that cross a month or year boundary with neither end on the
                     ' working date. Any case not matched here leaves DDType at 0 and takes the
                     ' union path below.
-                    If lFromyear <> lToYr And FromDate <> mworkingdate And ToDate <> mworkingdate Then
+                    If (lFromyear <> lToYr Or lFromMonth <> lToMonth) And FromDate <> mworkingdate And ToDate <> mworkingdate Then
                         TableName = "MonthlyTransactions"
                         DDType = 1
                     End If
@@ -90,13 +90,13 @@ Partial Public Class clsReport3
                         " and TrnRemit.BranchCode =Dt.BranchCode and TrnRemit.branchcode=" & mbranchcode
 
                 Else
-                    ' Example: a range from 15 Jan to 20 Mar of the same year, with the
-                    ' working date elsewhere, reaches this branch. The ToDate assignment runs
-                    ' last, so the March table is the one queried, together with
-                    ' Dailytransactions.
+                    ' Reached when one end of the range is the working date. The month table
+                    ' of the other end (MonthlyTransactions when the range spans months) is
+                    ' queried, together with Dailytransactions.
                     DDType = 2
                     If FromDate <> mworkingdate Then
                         TableName = GetTrnMonthTableName(FromDate, True)
+                        If lFromyear <> lToYr Or lFromMonth <> lToMonth Then TableName = "MonthlyTransactions"
                     End If
                     If ToDate <> mworkingdate Then
                         TableName = GetTrnMonthTableName(ToDate, True)
@@ -148,6 +148,7 @@ Partial Public Class clsReport3
             dt = OpenDataTable(SQ, "", True)
             If dt.Rows.Count = 0 Then
                 blnData = False
+                CallReport.m_Report.Close()
                 GetDraftSBMDtl = Nothing
                 Exit Function
             End If
@@ -244,9 +245,11 @@ Partial Public Class clsReport3
                 CType(CallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), TextObject).Text = "CPCS Bills Pending From Date : - " & dtFDate & " To Date :- " & dtTDate & "  As on date " & mworkingdate
                 CType(CallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), TextObject).Text = gStrRepHeader
                 CType(CallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
+                blnData = True
+                GetCPCSBiilsPending = CallReport.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True
-            GetCPCSBiilsPending = CallReport.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetCPCSBiilsPending", g_modName, True)
         End Try
