@@ -76,9 +76,9 @@ Partial Public Class clsReport3
                         strsql = strsql + " Order By sd.securityid "
                     Else
                         ' The mortgage number comes from sm in the mapped query and from the sd
-                        ' alias of securitymaster in the unmapped one. The ORDER BY alias must
-                        ' therefore follow mChkUnMapped.
-                        strsql = strsql + " Order By " & IIf(mChkUnMapped = 0, " sm.mortgageNo ", " sd.mortgageNo ") & "  "
+                        ' alias of securitymaster in the unmapped one. Both select it as the
+                        ' mortgageNo column, so the ORDER BY uses that selected name.
+                        strsql = strsql + " Order By mortgageNo "
                     End If
                 End If
                 ' The query runs only when the template loads. Otherwise rsTemp stays an empty new
@@ -374,6 +374,10 @@ Partial Public Class clsReport3
 
                 CType(mRepObj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
 
+            Else
+                blnData = False
+                GetNewNPAReport = Nothing
+                Exit Function
             End If
 
             blnData = True
