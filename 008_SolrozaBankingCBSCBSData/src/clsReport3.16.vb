@@ -119,10 +119,10 @@ Partial Public Class clsReport3
                     ' on.
                     Case Enums.EnumClass.DataBaseTypeEnum.Oracle
                         Call ExecuteQuery("Create table tmptable as select * from CashTrnView " & _
-                                "where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                "where acno between " & pFAcno & " and " & pTAcno, True, 180)
                     Case Enums.EnumClass.DataBaseTypeEnum.SQLServer
                         Call ExecuteQuery("Select * into tmptable  from CashTrnView " & _
-                                "where crdr < 4  and acno between " & pFAcno & " and " & pTAcno, True, 180)
+                                "where acno between " & pFAcno & " and " & pTAcno, True, 180)
                         Call ExecuteQuery(" create index ix_tmptable_trndate on tmptable (trndate);" & _
                                           "create index ix_tmptable_Acno on tmptable (Acno);" & _
                                           "create index ix_tmptable_type on tmptable (Type,status); ", True, 180)
@@ -146,27 +146,27 @@ Partial Public Class clsReport3
   " or " & _
   "         (tdbatchnumber in( " & _
   "  select tdbatchnumber from  " & TrnTableName & "  where  crdr " & Crdr & _
-  " And type < 26 and status = 0     and trndate = a.trndate and a.amount = amount and isnull(authorised,0)=1 and fundstrf<> 0 " & _
+  " And type < 26 and status = 0     and trndate = a.trndate and a.amount = amount and " & GetIsNullForSQL() & "(authorised,0)=1 and fundstrf<> 0 " & _
   "  and trnDate Between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' " & _
   "  and acno in (select hoaccountnumber from branchhoaccounts))   " & _
   " and crdr " & DrCrNot & " and branchcode <> transactioncode and " & _
   "  acno  not in (select hoaccountnumber from branchhoaccounts) " & _
   "   and trnDate Between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' " & _
   "  and acno between " & pFAcno & " and " & pTAcno & " " & _
-  "  And type < 21 and status = 0 and isnull(authorised,0)=1  And acno < 9999000000000)  " & _
+  "  And type < 21 and status = 0 and " & GetIsNullForSQL() & "(authorised,0)=1  And acno < 9999000000000)  " & _
   ") and   " & GetIsNullForSQL() & "(status,0)=0 and type < 26 and authorised= 1 " & _
   "   Group by acno Having Sum(Amount) >= 1000000)  and (x.crdr " & Crdr & _
   "  or " & _
   " " & vbTab & "(x.tdbatchnumber in( " & _
   "  select tdbatchnumber from  " & TrnTableName & "  where  crdr " & Crdr & "" & _
-  "  And type < 26 and status = 0     and trndate = x.trndate and x.amount = amount and isnull(authorised,0)=1 and fundstrf<> 0 " & _
+  "  And type < 26 and status = 0     and trndate = x.trndate and x.amount = amount and " & GetIsNullForSQL() & "(authorised,0)=1 and fundstrf<> 0 " & _
   "  and trnDate Between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' " & _
   "  and acno in (select hoaccountnumber from branchhoaccounts))   " & _
   " and x.crdr " & DrCrNot & " and x.branchcode <> x.transactioncode and " & _
   "   x.acno  not in (select hoaccountnumber from branchhoaccounts) " & _
   "   and x.trnDate Between '" & GetDateStringForSQL(pFDate, False) & "' and '" & GetDateStringForSQL(pTDate, False) & "' " & _
   "  and x.acno between " & pFAcno & " and " & pTAcno & " " & _
-  "  And x.type < 21 and x.status = 0 and isnull(x.authorised,0)=1  And x.acno < 9999000000000  " & _
+  "  And x.type < 21 and x.status = 0 and " & GetIsNullForSQL() & "(x.authorised,0)=1  And x.acno < 9999000000000  " & _
   ")" & _
   "  )and   " & GetIsNullForSQL() & "(x.status,0)=0 and x.type < 26 and x.authorised= 1  " & _
   "  and x.acno between " & pFAcno & " and " & pTAcno & " " & _
@@ -345,7 +345,7 @@ EventExitSub:
                                         " where AR.Acno = A.Acno " & _
                                         " and U.Code = AR.Spr " & _
                                         " and A.AcType = AT.Code " & _
-                                        " and AR.RejectDate between  '" & GetDateStringForSQL(varFromDate, False) & "' and '" & GetDateStringForSQL(varToDate, False) & "' and AR.AcNo Between " & dblStAcNo & " and " & dblEnAcNo
+                                        " and AR.RejectDate between  '" & GetDateStringForSQL(varFromDate, False) & "' and '" & GetDateStringForSQL(varToDate, False) & "' and AR.AcNo Between " & dblStAcNo & " and " & dblEnAcNo & strBrCmd
 
 
             AddToLog("GetAcRejectReasonReg", strSqlCmd)
