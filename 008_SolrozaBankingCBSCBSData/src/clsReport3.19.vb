@@ -169,6 +169,8 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
 " group by t.LiqCode,t.LiqDescr,t.regdescr  order by BFG.LiqCode "
 
                 End If
+            Else
+                Throw New Exception("Report template 10191 could not be loaded.")
             End If
 
             ' The full statement is logged before it runs, so a failing query can be read back
@@ -226,10 +228,11 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
 
                     ' The work table's column widths were taken from the source query. A
                     ' description longer than LiqDescr or regdescr makes this insert fail. The
-                    ' empty Catch then leaves no row for this counter, and the update that follows
-                    ' has nothing to change.
+                    ' Catch then passes the error on, so the run fails instead of returning a
+                    ' report without this ratio row.
                     ExecuteQuery(sSql, False, 180)
                 Catch exsql As Exception
+                    Throw
                 End Try
                 If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' SQL Server form. The UPDATE ... FROM joins baseline totals (a, liqcode 1)
