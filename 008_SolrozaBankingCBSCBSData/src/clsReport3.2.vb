@@ -247,6 +247,10 @@ Partial Public Class clsReport3
                                     " and am.acno = ld.acno and ac.acno = la.acno and ac.acno = ld.acno and  la.acno = ld.acno and a.CustomerNumber  = c.Code and nr.LoanApply  = 1 and nr.AdvApply = 1 and s.Code = la.SecurityCode " & _
                                     "and am.NPACode = np.Code and  " & GetIsNullForSQL() & "(am.NpaSubCode,-1) = " & GetIsNullForSQL() & "(np.NpaSubCode,-1) and a.acno between " & stAcno & " and " & EndAcno
 
+                    If mBranchCode <> 9999 Then
+                        mSelectQuery = mSelectQuery & " and a.BranchCode = " & mBranchCode
+                    End If
+
                     strCriteria = " NPA Query  Report  "
 
                 Case 4 'NPA Alert Report
@@ -398,20 +402,20 @@ Partial Public Class clsReport3
                                 ' set, the count uses only entries on or after it. With no such
                                 ' entry it falls back to the first instalment date if unserviced
                                 ' interest is positive, and otherwise to the working date, which
-                                ' gives 0 days. Here the Oracle date subtraction is oldest date
-                                ' minus working date.
+                                ' gives 0 days. Here the Oracle date subtraction is working date
+                                ' minus oldest date.
                                 mSelectQuery = " select n.acno , n.name ,  (select (NVL(sum(l.amount),0)*NVL(c.notrate,0))/" & CurValue & " from limitaccount L where l.acno = n.acno and NVL(l.status,0) <> 9) limit, " & _
                                            " (select sanctiondate  from limitaccount L where l.acno = n.acno and NVL(l.status,0) <> 9 and rownum < 2) sanctdt, " & _
                                            " NVL((select max(lastDtRec) From  interestmaster m where m.acno = n.acno and m.amountRec > 0),NULL) trndate, " & _
                                            " case when fstinstdate is not null then " & _
-                                           " NVL(NVL((select min(intapplydate) From interestmaster m where m.acno = n.acno and m.amount-NVL(m.amountRec,0)>0 and m.intapplydate>=n.fstinstdate),case when n.unservint>0 then n.fstinstdate else to_date('" & GetDateStringForSQL(WorkingDate, False) & "') end)-to_date('" & GetDateStringForSQL(WorkingDate, False) & "'),0) " & _
+                                           " NVL(to_date('" & GetDateStringForSQL(WorkingDate, False) & "')-NVL((select min(intapplydate) From interestmaster m where m.acno = n.acno and m.amount-NVL(m.amountRec,0)>0 and m.intapplydate>=n.fstinstdate),case when n.unservint>0 then n.fstinstdate else to_date('" & GetDateStringForSQL(WorkingDate, False) & "') end),0) " & _
                                            " Else " & _
-                                           " NVL(NVL((select min(intapplydate) From interestmaster m where m.acno = n.acno and m.amount-NVL(m.amountRec,0)>0),to_date('" & GetDateStringForSQL(WorkingDate, False) & "')) - to_date('" & GetDateStringForSQL(WorkingDate, False) & "'),0) end NoDays, " & _
+                                           " NVL(to_date('" & GetDateStringForSQL(WorkingDate, False) & "') - NVL((select min(intapplydate) From interestmaster m where m.acno = n.acno and m.amount-NVL(m.amountRec,0)>0),to_date('" & GetDateStringForSQL(WorkingDate, False) & "')),0) end NoDays, " & _
                                            " n.npadate as nparundate,(n.clearbalance*NVL(c.notrate,0))/" & CurValue & " as clearbalance,(NVL(n.unservint,0)*NVL(c.notrate,0))/" & CurValue & " as unservint,n.intprovrate,(NVL(n.intprov,0)*NVL(c.notrate,0))/" & CurValue & " as intprov," & _
                                            "n.prinprovrate,(NVL(n.prinprov,0)*NVL(c.notrate,0))/" & CurValue & " as prinprov, " & _
                                         " n.Classification  , n.prinratereq as Priproreqrate,((((abs(n.clearbalance)*NVL(c.notrate,0))/" & CurValue & ")-(NVL(n.intprov,0)*NVL(c.notRate,0))/" & CurValue & ")*n.prinratereq/100) as priProreqAmount,n.npacode  , " & _
                                         "nvl((select Name  From NPASubCodeMst where npacode = n.NPACode and " & GetIsNullForSQL() & "(npasubcode,-1)  = " & GetIsNullForSQL() & "(am.npasubcode,-1) ),'') as NpaSubDesc ," & _
-                                        "WorkingDate = ('" & GetDateStringForSQL(WorkingDate, False) & " '),n.actype,n.BranchCode   from " & mNpaTempTable & " n,accounts a,currency c " & _
+                                        "to_date('" & GetDateStringForSQL(WorkingDate, False) & "') WorkingDate,n.actype,n.BranchCode   from " & mNpaTempTable & " n,accounts a,currency c " & _
                                         ",accountMaster am where n.acno = am.acno and n.acno=a.acno and UPPER(a.currencycode)=UPPER(c.code) and a.acno between " & stAcno & " and " & EndAcno & "  order by npacode,n.acno  "
                             Else
                                 ' The SQL Server text writes 1 as the divisor when CurValue is
@@ -450,7 +454,7 @@ Partial Public Class clsReport3
                                                     " From ( " & mSelectQuery & " ) ab ", False, 180)
                                 End If
                             Else
-                                mSelectQuery = mSelectQuery & " order by n.npacode,n.acno  "
+                                If DBType <> DataBaseTypeEnum.Oracle Then mSelectQuery = mSelectQuery & " order by n.npacode,n.acno  "
                             End If
                         Else
                             ' History rows are filtered by the snapshot's own branch code, not the
@@ -675,7 +679,7 @@ Partial Public Class clsReport3
 
                     ' The movement subreport gets one row per account and snapshot date, ordered
                     ' so each account's classification history reads in date order.
-                    cms = "Select Acno, (Select Classification From inpaparameter where Code = NPACODE and npasubcode = npahistory.npasubcode ) as NPACODE, Workingdate from npahistory where WorkingDate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' order by acno, workingdate"
+                    cms = "Select Acno, (Select Classification From inpaparameter where Code = NPACODE and " & GetIsNullForSQL() & "(npasubcode,-1) = " & GetIsNullForSQL() & "(npahistory.npasubcode,-1) ) as NPACODE, Workingdate from npahistory where WorkingDate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' order by acno, workingdate"
 
                     Dim dt3 As New DataTable
                     dt3 = OpenDataTable(cms, "", True)
@@ -685,7 +689,7 @@ Partial Public Class clsReport3
                     ' Both bounds are EnDate, so only snapshots taken on the end date feed
                     ' NpaDays, and only those with NoDays of 58 or more.
                     mDaysQuery = " select a.NoDays, a.acno ,a.npacode  , " & GetIsNullForSQL() & "((select Name  From NPASubCodeMst where npacode = a.NPACode and " & _
-                                        GetIsNullForSQL() & "(npasubcode,-1) =" & GetIsNullForSQL() & "(b.npasubcode,-1) ),'') as NpaSubDesc , (Select Classification From inpaparameter where Code = a.NPACODE and npasubcode = a.npasubcode )  as classification   from npahistory a ,AccountMaster b where a.AcNo = b.AcNo and a.workingdate between '" & GetDateStringForSQL(EnDate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'"
+                                        GetIsNullForSQL() & "(npasubcode,-1) =" & GetIsNullForSQL() & "(b.npasubcode,-1) ),'') as NpaSubDesc , (Select Classification From inpaparameter where Code = a.NPACODE and " & GetIsNullForSQL() & "(npasubcode,-1) = " & GetIsNullForSQL() & "(a.npasubcode,-1) )  as classification   from npahistory a ,AccountMaster b where a.AcNo = b.AcNo and a.workingdate between '" & GetDateStringForSQL(EnDate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'"
                     If mBranchCode <> 9999 Then
                         mDaysQuery = mDaysQuery & " and a.branchcode= " & mBranchCode
                     End If
