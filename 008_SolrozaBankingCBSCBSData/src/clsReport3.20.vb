@@ -82,7 +82,7 @@ Partial Public Class clsReport3
                 Else
                     ' When the range starts on the working date, only branchglpl is read. The
                     ' range end is then ignored.
-                    strSQL = " select a.currencycode,'" & mworkingdate & "' as trndate, bl.Branchcode,bm.Name as branchName," & _
+                    strSQL = " select a.currencycode,'" & GetDateStringForSQL(mworkingdate, False) & "' as trndate, bl.Branchcode,bm.Name as branchName," & _
                    " at.GLaccountnumber,abs(bl.ClosingBalance) as ClosingBal,(SELECT " & GetIsNullForSQL() & _
                    "(brl.MaxCashLimit,0) as  MaxCashLimit  FROM branchcashlimit BrL Where bl.Branchcode =brl.BranchCode " & _
                    " AND a.currencycode = brl.currencycode ) MaxCashLimit " & _
@@ -161,7 +161,7 @@ Partial Public Class clsReport3
             strSQL.Append(" ApexBankToCFALetterDate,CFAToNabardLetterNo,CFAToNabardLetterDate,DocRenewalDate,at.alphacode,at.accountName,case when renewaldate < '" & GetDateStringForSQL(mWorkingDate, False) & "' then 1 else 0 end as Expire ")
             strSQL.Append(" ,DocEffectivedate from limitaccount l ,accounts a,accounttype at")
             ' Accounts with status 9 are left out. A null status counts as 0 and is kept.
-            strSQL.Append(" where l.Acno between " & mFromAcno & " and " & mToAcno & " and a.acno = l.acno and " & GetIsNullForSQL() & "(a.status,0)<>9 and a.actype = at.code " & strAdvanceBorro & " and at.code in (" & strSelection & ") ")
+            strSQL.Append(" where l.Acno between " & mFromAcno & " and " & mToAcno & " and a.acno = l.acno and " & GetIsNullForSQL() & "(a.status,0)<>9 and a.actype = at.code " & strAdvanceBorro & IIf(strSelection <> "", " and at.code in (" & strSelection & ") ", " "))
 
             ' Type 1 splits on the working date: subtype 1 keeps current limits whose limit status
             ' is not 9, and subtype 2 keeps lapsed ones. Type 2 filters on a date range.
@@ -273,25 +273,25 @@ Partial Public Class clsReport3
                             ' For example, a date of 31/03 and a next row on 02/04 opening at 5000
                             ' give 5000. With no later row, the account's own opening balance is
                             ' used.
-                            strSQL = " " & strSQL & " " & IIf(i <> 0, " Union ALL ", " ") & " Select p.customernumber as code,p.name ,p.actype,p.alphacode,p.accountName,sum(p.balance) as balance,p.SelDate,p.NoofAutomaticRenewal from " & _
+                            strSQL = " " & strSQL & " " & IIf(strSQL <> "", " Union ALL ", " ") & " Select p.customernumber as code,p.name ,p.actype,p.alphacode,p.accountName,sum(p.balance) as balance,p.SelDate,p.NoofAutomaticRenewal from " & _
                            " (select a.customernumber, a.acno,a.Name ,a.actype, cast('" & GetDateStringForSQL(CDate(mSlab(i)), False) & "' as datetime)  as SelDate,at.AlphaCode,at.AccountName, " & _
                            " " & GetIsNullForSQL() & "((select openingbalance from balances where acno = a.acno and trndate = (select min(b2.trndate) from balances b2 where b2.acno = a.acno and b2.trndate > '" & GetDateStringForSQL(CDate(mSlab(i)), False) & "') And RowNum = 1),a.OpeningBalance) as Balance," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal " & _
                            " from accounts a ,accounttype at " & _
                            " where a.actype = at.code " & _
                            strAdvanceBorro & _
-                           " And a.customernumber between " & mFCust & " and " & mTCust & " " & " and actype in (" & strSelection & ") ) p " & _
+                           " And a.customernumber between " & mFCust & " and " & mTCust & " " & IIf(strSelection <> "", " and actype in (" & strSelection & ") ", "") & ") p " & _
                            " group by p.actype,p.alphacode,p.accountName,p.NoofAutomaticRenewal,p.SelDate,p.customernumber,p.name "
 
                         Else
                             ' Same block as the Oracle branch, using top 1 where that branch uses
                             ' RowNum.
-                            strSQL = " " & strSQL & " " & IIf(i <> 0, " Union ALL ", " ") & " Select p.customernumber as code,p.name ,p.actype,p.alphacode,p.accountName,sum(p.balance) as balance,p.SelDate,p.NoofAutomaticRenewal from " & _
+                            strSQL = " " & strSQL & " " & IIf(strSQL <> "", " Union ALL ", " ") & " Select p.customernumber as code,p.name ,p.actype,p.alphacode,p.accountName,sum(p.balance) as balance,p.SelDate,p.NoofAutomaticRenewal from " & _
                            " (select a.customernumber, a.acno,a.Name ,a.actype, cast('" & GetDateStringForSQL(CDate(mSlab(i)), False) & "' as datetime)  as SelDate,at.AlphaCode,at.AccountName, " & _
                            " " & GetIsNullForSQL() & "((select top 1 openingbalance from balances where acno = a.acno and trndate > '" & GetDateStringForSQL(CDate(mSlab(i)), False) & "' order by trndate),a.OpeningBalance) as Balance," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal " & _
                            " from accounts a ,accounttype at " & _
                            " where a.actype = at.code " & _
                            strAdvanceBorro & _
-                           " And a.customernumber between " & mFCust & " and " & mTCust & " " & " and actype in (" & strSelection & ") ) p " & _
+                           " And a.customernumber between " & mFCust & " and " & mTCust & " " & IIf(strSelection <> "", " and actype in (" & strSelection & ") ", "") & ") p " & _
                            " group by p.actype,p.alphacode,p.accountName,p.NoofAutomaticRenewal,p.SelDate,p.customernumber,p.name "
                         End If
 
