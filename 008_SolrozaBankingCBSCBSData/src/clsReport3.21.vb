@@ -171,7 +171,7 @@ Partial Public Class clsReport3
             & " and " & GetIsNullForSQL() & "(a.currencycode,'')= " & GetIsNullForSQL() & "(b.currencycode,'')) b " _
             & " ,BranchCashLimit C" _
                 & " where a.Branchcode= b.branchcode and a.currencycode= b.currencycode" _
-                & " and a.Branchcode = c.branchcode "
+                & " and a.Branchcode = c.branchcode and a.currencycode = c.currencycode "
 
             If Not mAllbranch And mBranchCode <> 0 Then
                 strSQL = strSQL & " and a.branchcode =" & mBranchCode
