@@ -97,12 +97,13 @@ Partial Public Class clsReport3
                            "(with  clearbal as (select acno ,openingbalance from balances where trndate >='" & GetDateStringForSQL(pWorkingDate, False) & "' order by trndate) " & _
                            " Select M.BranchCode,BM.Name brName,M.ACno,M.Name,M.BaseType,m.actype, t.AlphaCode,T.AccountName ,m.currencycode, 0 TotOpAcs , OpeningBalance as OpeningBal , " & _
                            " nvl(nvl((select  closingbalance from balances where balances.acno=am.acno and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
-                           " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance) as closebal, " & _
-                           " (ClearBalance * (select nvl(notrate,1) from currency where code='USD')) TotAmtUSD" & _
+                           " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance) as ClosingBal, " & _
+                           " (nvl(nvl((select  closingbalance from balances where balances.acno=am.acno and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
+                           " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance) * (select nvl(notrate,1) from currency where code=m.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
                            ",ctc.Description CustTypeDescr  from Accounts M inner join BranchMaster BM on M.BranchCode = BM.Code " & _
                            " inner join customer c on M.CustomerNumber = C.Code " & _
                            " left outer join customertypecontrol ctc on c.customerType = ctc.customertype and c.basetype = ctc.basetype ,AccountMaster AM, AccountType T " & _
-                           " Where(M.AcType = T.Code And UPPER(M.CurrencyCode) = UPPER(T.CurrencyCode) And nvl(M.Status, 0) <> 9 And M.BaseType > 1) " & _
+                           " Where(M.AcType = T.Code And UPPER(M.CurrencyCode) = UPPER(T.CurrencyCode) And (nvl(M.Status, 0) <> 9 or (nvl(M.Status,0)=9 and m.closingdate >='" & GetDateStringForSQL(pWorkingDate, False) & "')) And M.BaseType > 1 and m.openingdate <='" & GetDateStringForSQL(pWorkingDate, False) & "') " & _
                            " And M.Acno=AM.Acno And m.BranchCode=AM.BranchCode ")
                             If pBrCode <> HOBRANCHCODE Then
                                 m_strSQL.Append(" And M.BranchCode = " & pBrCode)
@@ -110,13 +111,14 @@ Partial Public Class clsReport3
                             m_strSQL.Append(") a ")
                             m_strSQL.Append(" union all select *from (with clearbal as (select *from fdbalances where trndate >'" & GetDateStringForSQL(pWorkingDate, False) & "' order by trndate) " & _
                                 " Select A.BranchCode,BM.Name brName,A.ACno,A.Name,A.BaseType,m.Scheme actype, t.AlphaCode,T.AccountName,a.currencycode , 0 TotOpAcs , OpeningBalance OpeningBal , " & _
-                                "nvl((select f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and trndate='15/mar/2011'), " & _
+                                "nvl((select f.closingbalance from fdbalances f where f.acno=m.acno and f.depositnumber=m.depositnumber and f.trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
                                 " nvl((select  f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and rownum <2 ),(nvl(depositamount,0)-nvl(partwithdrawal,0)))) as  clearbalance " & _
-                                " ,((nvl(depositamount,0) - nvl(partwithdrawal,0)) * (select nvl(notrate,1) from currency where code='USD')) TotAmtUSD" & _
+                                " ,(nvl((select f.closingbalance from fdbalances f where f.acno=m.acno and f.depositnumber=m.depositnumber and f.trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
+                                " nvl((select  f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and rownum <2 ),(nvl(depositamount,0)-nvl(partwithdrawal,0)))) * (select nvl(notrate,1) from currency where code=a.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
                                 ",ctc.Description CustTypeDescr  from Accounts A inner join BranchMaster BM on A.BranchCode = BM.Code " & _
                                 " inner join customer c on A.CustomerNumber = C.Code " & _
                                 " left outer join customertypecontrol ctc on c.customerType = ctc.customertype and c.basetype = ctc.basetype ,DepositMaster M,AccountType T " & _
-                                " Where(m.Scheme = t.Code And nvl(m.Status, 0) <> 9)  And A.Acno=M.Acno And A.Basetype=6 And A.Actype=T.Code And UPPER(A.CurrencyCode)=UPPER(T.CurrencyCode) " & _
+                                " Where(m.Scheme = t.Code And (nvl(m.Status, 0) <> 9 or (nvl(m.Status,0)=9 and m.closingdate >='" & GetDateStringForSQL(pWorkingDate, False) & "')) and m.DepositDate <='" & GetDateStringForSQL(pWorkingDate, False) & "')  And A.Acno=M.Acno And A.Basetype=6 And A.Actype=T.Code And UPPER(A.CurrencyCode)=UPPER(T.CurrencyCode) " & _
                                 " And A.BranchCode=M.BranchCode ")
                             If pBrCode <> HOBRANCHCODE Then
                                 m_strSQL.Append(" And A.BranchCode = " & pBrCode)
@@ -190,7 +192,7 @@ Partial Public Class clsReport3
                                         "select ab.BranchCode,ab.actype,ab.currencycode, ab.AlphaCode , count(*) as TotOpAcs , MAx(ab.OpeningBal) as OpeningBal , Max(ab.ClosingBal  ) as ClosingBal ,ab.GLaccountnumber  " & _
                                         "from (Select t.glaccountnumber, M.BranchCode,m.actype,m.currencycode, t.AlphaCode ,  OpeningBalance as OpeningBal ," & _
                                         "(nvl((select closingbalance from balances where acno=t.glaccountnumber and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "' and branchcode =m.branchcode), " & _
-                                        " nvl((select openingbalance from balances where acno=t.glaccountnumber and trndate>'" & GetDateStringForSQL(pWorkingDate, False) & "' and branchcode =m.branchcode and rownum < 2 ), " & _
+                                        " nvl((select openingbalance from balances where acno=t.glaccountnumber and branchcode =m.branchcode and rownum < 2 and trndate=(select min(trndate) from balances where acno=t.glaccountnumber and trndate>'" & GetDateStringForSQL(pWorkingDate, False) & "' and branchcode =m.branchcode)), " & _
                                         " (nvl((select closingbalance from branchglpl where acno = t.glaccountnumber and branchcode =  m.branchcode),0))))) as ClosingBal from Accounts M, AccountType T " & _
                                         "Where M.AcType = T.Code  And UPPER(M.CurrencyCode)=UPPER(T.CurrencyCode) And (NVL(M.Status,0) <> 9 or (NVL(M.Status,0)=9 and m.closingdate >'" & GetDateStringForSQL(pWorkingDate, False) & "')) And  M.BaseType > 1 and m.openingdate <='" & GetDateStringForSQL(pWorkingDate, False) & "'")
 
