@@ -78,11 +78,11 @@ Partial Public Class clsReport3
                     "AND A.ACNO BETWEEN " & pFromAcno & " AND " & pToAcno & " AND A.STATUS = 0 AND A.AUTHORISED = 1 " & _
                     "GROUP BY A.ACNO", True, 180)
 
-            ' Balance is taken from the first BALANCES row dated on or after pToDate; where that
+            ' Balance is taken from the last BALANCES row dated on or before pToDate; where that
             ' row has no closing balance, the account's opening balance is used instead.
             ExecuteQuery("SELECT A.ACNO, " & GetIsNullForSQL() & "(A.CLOSINGBALANCE, B.OPENINGBALANCE) AS BALANCE into tmpa2 FROM ACCOUNTS B, BALANCES A " & _
                         "WHERE B.ACNO = A.ACNO AND A.ACNO BETWEEN " & pFromAcno & " AND " & pToAcno & "" & _
-                        "AND A.TRNDATE = (SELECT MIN(TRNDATE) FROM BALANCES C WHERE C.ACNO = B.ACNO AND C.TRNDATE >= '" & CDate(pToDate).ToString(SQLDATEFORMAT(False)) & "')", True, 180)
+                        "AND A.TRNDATE = (SELECT MAX(TRNDATE) FROM BALANCES C WHERE C.ACNO = B.ACNO AND C.TRNDATE <= '" & CDate(pToDate).ToString(SQLDATEFORMAT(False)) & "')", True, 180)
 
             ' Accounts closed after pToDate are still listed and those opened after it are left
             ' out; the WHERE match on am.acno drops accounts with no AccountMaster row despite the
