@@ -13,9 +13,9 @@ Partial Public Class clsReport3
         Dim RS As New DataTable
         Dim rWhere As String
         Dim clsReport As New clsCallReport
+        Dim pDateTime As String = Nothing
 
         Try
-            Dim pDateTime As String
 
             If clsReport.GetReport(13507, Enums.EnumClass.RptFileTypeEnum.Crystal, True) = False Then Return Nothing
 
@@ -96,7 +96,7 @@ Partial Public Class clsReport3
         Finally
             Select Case DBType
                 Case Enums.EnumClass.DataBaseTypeEnum.Oracle
-                    DropTableExist(TrnTableName, True)
+                    DropTableExist(If(pDateTime, TrnTableName), True)
                 Case Else
                     cnClose()
             End Select
@@ -141,7 +141,7 @@ Partial Public Class clsReport3
                 Case Enums.EnumClass.DataBaseTypeEnum.SQLServer
                     SB.Append(" and A.SMSSentDate between '" & GetDateStringForSQL(mFDate, False) & " " & GetTimeStringForSQL(mFTime) & ":00' " & " and '" & GetDateStringForSQL(mTdate, False) & " " & GetTimeStringForSQL(mTTime) & ":59' ")
                 Case Enums.EnumClass.DataBaseTypeEnum.Oracle
-                    SB.Append(" and to_char(A.EntryDate,'mm/dd/yyyy') between '" & GetDateStringForSQL(mFDate, False) & "' " & " and '" & GetDateStringForSQL(mTdate, False) & "' ")
+                    SB.Append(" and A.SMSSentDate between to_date('" & mFDate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " " & GetTimeStringForSQL(mFTime) & ":00','yyyy-mm-dd hh24:mi:ss') " & " and to_date('" & mTdate.ToString("yyyy-MM-dd", Globalization.CultureInfo.InvariantCulture) & " " & GetTimeStringForSQL(mTTime) & ":59','yyyy-mm-dd hh24:mi:ss') ")
             End Select
             SB.Append(" and A.Customernumber between " & mlngStCustNo & " and " & mlngEnCustNo)
             If mFromAcNo > 0 And mToAcNo > 0 Then
