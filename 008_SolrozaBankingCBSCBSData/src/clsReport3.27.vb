@@ -226,7 +226,7 @@ Partial Public Class clsReport3
             Else
                 strsql = "select sum(maturityamount) as tot, " & _
                 "new =(select sum(maturityamount) from depositmaster  where IsNull(status,0) <> 9 and maturitydate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "' and acno in(select acno from accounts where customernumber = " & mCustNo & ")), " & _
-                " clos=(select sum(maturityamount) from depositmaster where  status = 9 and maturitydate < closingdate and  maturitydate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "' and acno in(select acno from accounts where customernumber = " & mCustNo & "))  " & _
+                " clos=(select sum(maturityamount) from depositmaster where  status = 9 and maturitydate < closingdate and  closingdate between  '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and '" & Enddate.ToString(SQLDATEFORMAT(False)) & "' and acno in(select acno from accounts where customernumber = " & mCustNo & "))  " & _
                 "from depositmaster where IsNull(status,0) <> 9 and maturitydate < '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and acno in(select acno from accounts where customernumber = " & mCustNo & ")"
             End If
             AddToLog(Proc, strsql)
@@ -244,7 +244,7 @@ Partial Public Class clsReport3
                         Next
 
                         On_Total = IIf(IsDBNull(A_Total), 0, A_Total) + IIf(IsDBNull(a_Amount), 0, a_Amount) - IIf(IsDBNull(b_total), 0, b_total)
-                        blnOK = StringToRs(dt, "        Amount        " & setStrVal(A_Total, 15, 2) & setStrVal(a_Amount, 16, 2) & setStrVal(b_total, 16, 2))
+                        blnOK = StringToRs(dt, "        Amount        " & setStrVal(A_Total, 15, 2) & setStrVal(a_Amount, 16, 2) & setStrVal(b_total, 16, 2) & setStrVal(On_Total, 16, 2))
                     End If
                 End With
             End If
