@@ -104,6 +104,8 @@ Partial Public Class clsReport3
                             "u.Name as UserName,u.loancollecttype from AssignmentListFieldOfficer ac,Accounts a,customer c,users u where a.acno =ac.acno " & _
                             "and a.customernumber = c.code  and ac.assignto = u.code and ac.status = 2 " & _
                             " and u.Loancollecttype = 2  "
+
+                mHeadingStr = "Appointment List For Field Officer "
             ElseIf pCallerType = 2 Then
                 mSQLString = "select ac.*,a.name,cellphone,ResPhone1,ResPhone2,OffPhone1,Offphone2," & _
                             "'" & GetDateStringForSQL(WorkingDate, False) & "' as WorkingDate,u.code,u.alphacode," & _
@@ -111,6 +113,8 @@ Partial Public Class clsReport3
                             "users u where a.acno =ac.acno " & _
                             "and a.customernumber = c.code  and ac.assignto = u.code and ac.status = 2  " & _
                             "  and u.Loancollecttype = 3 "
+
+                mHeadingStr = "Appointment List For Collector "
 
             End If
 
@@ -150,6 +154,8 @@ Partial Public Class clsReport3
                         mSQLString = mSQLString & " Order by u.alphacode,ac.overdueamount"
                         mHeadingStr = "Staff Wise Amount Wise " & mHeadingStr
                 End Select
+            Else
+                Return Nothing
             End If
 
             dtAdt = OpenDataTable(mSQLString, "", True)
@@ -205,9 +211,9 @@ Partial Public Class clsReport3
                         sql.Append("select distinct acno,(select top 1 actioncode from trndirectchargesentry where acno=a.acno order by trndate desc) actioncode into " & tmpDirectChg & " from trndirectchargesentry a where trndate between '" & GetDateStringForSQL(CDate(fromDate), False) & "' and '" & GetDateStringForSQL(CDate(toDate), False) & "'")
                         ExecuteQuery(sql.ToString, False, 180)
                     Case DataBaseTypeEnum.Oracle
-                        ' On Oracle the join source is an inline view of every distinct
-                        ' account/action pair, with no date range.
-                        tmpDirectChg = "(select distinct acno,actioncode from trndirectchargesentry )"
+                        ' On Oracle the join source is an inline view of each account's
+                        ' latest action code by trndate, with no date range.
+                        tmpDirectChg = "(select acno,actioncode from (select acno,actioncode,row_number() over (partition by acno order by trndate desc) rn from trndirectchargesentry) where rn = 1)"
                 End Select
                 ' Clears the builder so the temp-table statement is not carried into the report
                 ' query.
