@@ -56,20 +56,20 @@ Public Partial Class clsReport3
                            If mBranchCode <> HOBRANCHCODE Then
                                strSQL = strSQL & "  and d.branchcode=" & mBranchCode
                            End If
-                           ' An account can contribute two rows to ax, one from dailytransactions
-                           ' and one from monthlytrnview, and the outer sum adds them. Only
+                           ' An account can contribute two rows to x, one from dailytransactions
+                           ' and one from monthlytrnview, and ax adds them per budget. Only
                            ' authorised entries with a null or zero status and crdr above 3
                            ' count. The date range limits only the monthlytrnview part.
-                           strSQL = strSQL & " left outer join budgetaccounts ba on d.budgetid = ba.budgetid " _
-                                       & " left outer join (select sum(amount) actualexp, ba.acno " _
+                           strSQL = strSQL & " left outer join (select bb.budgetid, sum(x.actualexp) actualexp " _
+                                       & " from budgetaccounts bb inner join (select sum(amount) actualexp, ba.acno " _
                                        & " from budgetaccounts ba inner join dailytransactions d on ba.acno = d.acno" _
                                        & " and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 and d.crdr > 3 group by ba.acno " _
-                                       & " union " _
+                                       & " union all " _
                                        & " select sum(amount) actualexp, ba.acno " _
                                        & " from budgetaccounts ba inner join monthlytrnview d on ba.acno = d.acno" _
                                        & " and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 " _
                                        & " and d.crdr > 3 and trndate between '" & GetDateStringForSQL(StartDate, False) & "' and '" & GetDateStringForSQL(EndDate, False) & "' " _
-                                       & " group by ba.acno) ax on ba.acno = ax.acno " _
+                                       & " group by ba.acno) x on bb.acno = x.acno group by bb.budgetid) ax on d.budgetid = ax.budgetid " _
                                        & " where bgm.budgetMainGrpcode = " & mainBudgetGroupId
                            ' A group id of 0 or less keeps every group of the main group.
                            If BudgetGroupId > 0 Then
@@ -93,7 +93,7 @@ Public Partial Class clsReport3
                                        & " left outer join (select sum(amount) actualexp, ba.acno " _
                                        & " from budgetaccounts ba inner join dailytransactions d on ba.acno = d.acno" _
                                        & " and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 and d.crdr > 3 group by ba.acno " _
-                                       & " union " _
+                                       & " union all " _
                                        & " select sum(amount) actualexp, ba.acno " _
                                        & " from budgetaccounts ba inner join monthlytrnview d on ba.acno = d.acno" _
                                        & " and d.Authorised=1 AND " & GetIsNullForSQL() & "(d.Status,0)=0 " _
