@@ -123,6 +123,7 @@ Partial Public Class clsReport3
                         dr("amountbase") = 0
                         dr("amountProv") = 0
                         dr("reasion") = ""
+                        dr("intduedate") = DBNull.Value
 
                         If dr("DueInstalment") > dr("PaidInstalment") Then
                             ' Steps back one frequency period per overdue instalment, with 30 days
@@ -148,21 +149,21 @@ Partial Public Class clsReport3
 
 
                         If rsNpaLast.Rows.Count > 0 Then
-                            rsNpaLast.Rows.Find("acno =" & dr("acno"))
+                            Dim npaRows() As DataRow = rsNpaLast.Select("acno =" & dr("acno"))
 
-                            For Each rw As DataRow In rsNpaLast.Rows
-                                rw("turnInt") = dr("IBase")
-                                rw("turnintProv") = rw("IProv")
+                            For Each rw As DataRow In npaRows
+                                dr("turnInt") = rw("IBase")
+                                dr("turnintProv") = rw("IProv")
 
-                                rw("amountbase") = rw("ABase")
-                                rw("amountProv") = rw("AProv")
+                                dr("amountbase") = rw("ABase")
+                                dr("amountProv") = rw("AProv")
 
-                                rw("npaint") = rw("TBase")
-                                rw("npaintprov") = rw("TProv")
+                                dr("npaint") = rw("TBase")
+                                dr("npaintprov") = rw("TProv")
 
                                 ' Five Y/N flags separated by spaces, such as "Y N N Y N", read
                                 ' against the Reasion 1 to 5 legend.
-                                rw("reasion") = IIf(rw("NpaReasion1"), "Y", "N") & " " & _
+                                dr("reasion") = IIf(rw("NpaReasion1"), "Y", "N") & " " & _
                                                 IIf(rw("NpaReasion2"), "Y", "N") & " " & _
                                                 IIf(rw("NpaReasion3"), "Y", "N") & " " & _
                                                 IIf(rw("NpaReasion4"), "Y", "N") & " " & _
@@ -180,8 +181,8 @@ Partial Public Class clsReport3
                         AddToLog("rnpaCalculation", mSql)
                         dsInterest = OpenDataTable(mSql, vbNullString, True)
 
-                        ' When no interest row matches, intduedate keeps the opening date copied
-                        ' in by the main query, because it is not reset with the other columns.
+                        ' When no interest row matches, intduedate stays empty, because it is
+                        ' reset with the other columns.
                         If dsInterest.Rows.Count > 0 Then
                             If Not IsDBNull(dsInterest.Rows(0).Item("intoddate")) Then
                                 dr("intduedate") = CDate(dsInterest.Rows(0).Item("intoddate"))
@@ -323,6 +324,7 @@ Partial Public Class clsReport3
                 ' This is outside the inner Try, so a missing Text29 raises through the outer
                 ' handler.
                 CType(Myreport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text29"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = mSql
+                rnpaCalculation = True
 
 
             End If
