@@ -513,7 +513,7 @@ Partial Public Class clsReport3
             dtData.Rows.Add(drNewRow)
 
             'Flow 10 ac limit exceed
-            mSqlQuery = " select 10 as sr, acno, null as renewaldate,(select sum(amount) from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 and acno =am.acno) as ref  from accountmaster am where acno in( " & strAccNos & ") and clearbalance > (select sum(amount) from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 and acno in(" & strAccNos & ")) "
+            mSqlQuery = " select 10 as sr, acno, null as renewaldate,(select sum(amount) from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 and acno =am.acno) as ref  from accountmaster am where acno in( " & strAccNos & ") and clearbalance > (select sum(amount) from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 and acno =am.acno) "
             AddToLog("getCustAlert", mSqlQuery)
             dtData2 = OpenDataTable(mSqlQuery, "", True)
             If dtData2.Rows.Count > 0 Then
@@ -1133,7 +1133,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            mSqlQuery = mSqlQuery & " from OutwardReturn where acno in(" & strAccNos & ") and trndate between  '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(StDate, False) & "' "
+            mSqlQuery = mSqlQuery & " from OutwardReturn where acno in(" & strAccNos & ") and trndate between  '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Enddate, False) & "' "
             AddToLog("getCustAlert", mSqlQuery)
             dtData2 = OpenDataTable(mSqlQuery, "", True)
             If dtData2.Rows.Count > 0 Then
@@ -1176,7 +1176,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            mSqlQuery = mSqlQuery & " from InwardReturn where acno in(" & strAccNos & ") and trndate between  '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(StDate, False) & "' "
+            mSqlQuery = mSqlQuery & " from InwardReturn where acno in(" & strAccNos & ") and trndate between  '" & GetDateStringForSQL(StDate, False) & "' and '" & GetDateStringForSQL(Enddate, False) & "' "
             AddToLog("getCustAlert", mSqlQuery)
             dtData2 = OpenDataTable(mSqlQuery, "", True)
             If dtData2.Rows.Count > 0 Then
