@@ -221,7 +221,7 @@ Partial Public Class clsReport3
                     ' in the query keep each term numeric when a period has no guarantees. The
                     ' extra Space(10) and the widths 17, 17, 24 and 21 align with the header at
                     ' 134.
-                    blnCurrency = StringToRs(rsTemp, "        Amount          " & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("tot"), "0.00"), 17, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("New"), "0.00"), 17, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("clos"), "0.00"), 24, 0) & Space(10) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("tot") + rsrep.Rows(0).Item("New") - rsrep.Rows(0).Item("clos"), "0.00"), 21, 0))
+                    blnCurrency = StringToRs(rsTemp, "        Amount          " & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("tot"), "0.00"), 17, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("New"), "0.00"), 17, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("clos"), "0.00"), 24, 0) & Space(10) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(IIf(IsDBNull(rsrep.Rows(0)("tot")), 0, rsrep.Rows(0)("tot")) + IIf(IsDBNull(rsrep.Rows(0)("New")), 0, rsrep.Rows(0)("New")) - IIf(IsDBNull(rsrep.Rows(0)("clos")), 0, rsrep.Rows(0)("clos")), "0.00"), 21, 0))
                 End If
             End If
 
@@ -259,9 +259,11 @@ Partial Public Class clsReport3
             ' Each term is checked with IsDBNull because Oracle sums and subquery values can come
             ' back null. A DBNull inside the addition would throw. The result is opening + new
             ' overdue − reversed. For example, 12 + 4 − 2 gives a total of 14.
-            dblAmount = IIf(IsDBNull(rsrep.Rows(0)("tot")), 0, rsrep.Rows(0)("tot")) + IIf(IsDBNull(rsrep.Rows(0)("New")), 0, rsrep.Rows(0)("New")) - IIf(IsDBNull(rsrep.Rows(0)("clos")), 0, rsrep.Rows(0)("clos"))
+            If rsrep.Rows.Count > 0 Then
+                dblAmount = IIf(IsDBNull(rsrep.Rows(0)("tot")), 0, rsrep.Rows(0)("tot")) + IIf(IsDBNull(rsrep.Rows(0)("New")), 0, rsrep.Rows(0)("New")) - IIf(IsDBNull(rsrep.Rows(0)("clos")), 0, rsrep.Rows(0)("clos"))
 
-            blnCurrency = StringToRs(rsTemp, "        No.of A/c's   " & setStrVal(rsrep.Rows(0).Item("tot"), 15, 0) & setStrVal(rsrep.Rows(0).Item("New"), 16, 0) & setStrVal(rsrep.Rows(0).Item("clos"), 16, 0) & setStrVal(dblAmount, 16, 0))
+                blnCurrency = StringToRs(rsTemp, "        No.of A/c's   " & setStrVal(rsrep.Rows(0).Item("tot"), 15, 0) & setStrVal(rsrep.Rows(0).Item("New"), 16, 0) & setStrVal(rsrep.Rows(0).Item("clos"), 16, 0) & setStrVal(dblAmount, 16, 0))
+            End If
 
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 strSql = " select sum(maturityamount) as tot,b.new,c.clos from depositmaster a, " & _
@@ -529,7 +531,7 @@ Partial Public Class clsReport3
                 End If
             End If
 
-            strSql = "select count(*) loginfail from loginhistory  h,users u where u.code = h.userid and status = 0 and starttime > '" & GetDateStringForSQL(StDate, False) & "' and starttime < '" & StDate.ToString(SQLDATEFORMAT(False)) & "' and branchcode =" & BrCode
+            strSql = "select count(*) loginfail from loginhistory  h,users u where u.code = h.userid and status = 0 and starttime >= '" & GetDateStringForSQL(StDate, False) & "' and starttime < '" & GetDateStringForSQL(StDate.AddDays(1), False) & "' and branchcode =" & BrCode
 
             AddToLog("GetBranchProfile", strSql)
             rsrep = OpenDataTable(strSql, "", True)
@@ -597,7 +599,7 @@ Partial Public Class clsReport3
                     ' Net position = upto-date income − expence. For example, 5000.00 − 3200.00
                     ' prints 1800.00. These fields are appended to the today's fields built at
                     ' 504.
-                    strStringToPrint = strStringToPrint + setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("Income"), "0.00"), 20, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("expence"), "0.00"), 20, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("Income") - rsrep.Rows(0).Item("expence"), "0.00"), 20, 0)
+                    strStringToPrint = strStringToPrint + setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("Income"), "0.00"), 20, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(rsrep.Rows(0).Item("expence"), "0.00"), 20, 0) & setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(IIf(IsDBNull(rsrep.Rows(0)("Income")), 0, rsrep.Rows(0)("Income")) - IIf(IsDBNull(rsrep.Rows(0)("expence")), 0, rsrep.Rows(0)("expence")), "0.00"), 20, 0)
                 End If
             End If
             blnCurrency = StringToRs(rsTemp, strStringToPrint)
@@ -766,7 +768,7 @@ Partial Public Class clsReport3
             AddToLog("GetBranchProfile", strSql)
             rsrep = OpenDataTable(strSql, "", True)
             If IsNothing(rsrep) = False Then
-                If rsrep.Rows.Count = 0 Then
+                If rsrep.Rows.Count > 0 Then
                     For Each row In rsrep.Rows
                         blnCurrency = StringToRs(rsTemp, Space(7) & setStrLen(row.Item("Name"), 20) & setStrVal(row.Item("NoOfTrn"), 18, 0) & setStrVal(row.Item("Amount"), 20, 0) & setStrVal(row.Item("CLearBalance"), 20, 0))
                     Next
@@ -797,7 +799,7 @@ Partial Public Class clsReport3
             AddToLog("GetBranchProfile", strSql)
             rsrep = OpenDataTable(strSql, "", True)
             If IsNothing(rsrep) = False Then
-                If rsrep.Rows.Count = 0 Then
+                If rsrep.Rows.Count > 0 Then
                     For Each row In rsrep.Rows
                         blnCurrency = StringToRs(rsTemp, Space(5) & setStrLen(row.Item("Name"), 25) & setStrVal(row.Item("cnt"), 15, 0) & setStrVal(row.Item("Amt"), 20, 0) & setStrVal(row.Item("bal"), 20, 0))
                     Next
@@ -967,6 +969,7 @@ Partial Public Class clsReport3
                         strStringToPrint += setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(row2.Item("Amt"), "0.00"), 17, 0)
                         dec += row2.Item("Amt")
                     Next
+                    strStringToPrint += setStrVal(Microsoft.VisualBasic.Compatibility.VB6.Format(dec, "0.00"), 17, 0)
                 End If
             End If
             blnCurrency = StringToRs(rsTemp, strStringToPrint)
