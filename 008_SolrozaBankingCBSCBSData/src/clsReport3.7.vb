@@ -26,7 +26,7 @@ Partial Public Class clsReport3
 			BCIssueSumm = False
 			
 			'UPGRADE_WARNING: Use of Null/IsNull() detected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="2EED02CB-5C0E-4DC1-AE94-4FAA3A30F51A"'
-			If Not IsDBNull(BrCode) Then
+			If BrCode <> 0 Then
 				BranchQry = " and branchcode =" & BrCode
 			Else
 				BranchQry = ""
@@ -347,9 +347,10 @@ nextSr:
 						 " (select count(*) from chequebookstocktrnbr where branchcode =a.branchcode and pages =a.pages and currencycode=a.currencycode " & _
 						 " and (issueby is not null or issueby <>0) and issuedate = '" & CDate(stDate).ToString(SQLDATEFORMAT(False)) & "') as issued " & _
 						 " from chequebookstocktrnbr a "
+			End If
 				
 				' The branch filter and the GROUP BY that collapses duplicate
-				' branch/currency/pages rows are added only on SQL Server.
+				' branch/currency/pages rows are added for both databases.
 				If BrCode > 0 Then
 					Strsql = Strsql & " where a.branchcode =" & BrCode
 				End If
@@ -357,7 +358,6 @@ nextSr:
 				
 				Strsql = Strsql & " group by a.currencycode,a.pages,a.branchcode " & _
 						 " order by a.pages"
-			End If
 			
 			AddToLog("ChequeStock", Strsql)
 			
