@@ -122,6 +122,12 @@ Partial Public Class clsReport3
 
                 ' Stag alternates the line kind: False builds the count line, True builds the
                 ' amount line.
+                If Len(tstring) = 13 AndAlso rsTemp.Rows(PNO)("ind") <> "t" Then
+                    tstring = tstring & IIf(Stag, " Amount    ", " No of A/c ") & Space(14)
+                End If
+                If Len(tstring) = 38 AndAlso rsTemp.Rows(PNO)("ind") = "c" Then
+                    tstring = tstring & Space(14)
+                End If
                 If Stag Then
                     ' The length shows which column comes next: the label is 13 characters (5 +
                     ' 8), and label plus 11-character caption plus a 14-wide value is 38. Columns
@@ -143,13 +149,13 @@ Partial Public Class clsReport3
                     End If
                 End If
                 lBaseType = rsTemp.Rows(PNO)("BaseType")
-                If PNO = rsTemp.Rows.Count - 1 OrElse (lBaseType <> rsTemp.Rows(PNO)("BaseType") Or PNO = rsTemp.Rows.Count - 1) Then
+                If PNO = rsTemp.Rows.Count - 1 OrElse lBaseType <> rsTemp.Rows(PNO + 1)("BaseType") Then
                     If Not StringToRs(rs, tstring) Then Exit Function
                     Stag = Not Stag
                     If Stag Then
-                        rsTemp = Nothing
-                    ElseIf Not rsTemp.Rows.Count - 1 Then
-                        l = PNO
+                        PNO = l - 1
+                    Else
+                        l = PNO + 1
                     End If
                     tstring = ""
                 End If
