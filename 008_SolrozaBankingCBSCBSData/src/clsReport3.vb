@@ -116,10 +116,10 @@ Partial Public Class clsReport3
                         ' WorkingDate 15-Mar, the anchor is the end of February, and the first
                         ' bucket covers intapplydate after that day up to one month later.
                         fd1.Text = "if {ado.intapplydate} > DateAdd ('M'," & Firstmon & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate}))," & _
-                                    "DateValue ({@WorkDate}))) and {ado.intapplydate} <= DateAdd ('M'," & Secondmon & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate})),DateValue ({@WorkDate}))) then {ado.netamount} "
+                                    "DateValue ({@WorkDate}))) and {ado.intapplydate} <= DateAdd ('M'," & (Secondmon + IIf(x > 7, 2, 0)) & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate})),DateValue ({@WorkDate}))) then {ado.netamount} "
                         fd2 = .DataDefinition.FormulaFields.Item(x + 17)
                         fd2.Text = "if {ado.intapplydate} > DateAdd ('M'," & Firstmon & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate}))," & _
-                                    "DateValue ({@WorkDate}))) and {ado.intapplydate} <= DateAdd ('M'," & Secondmon & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate})),DateValue ({@WorkDate}))) then {ado.amount}"
+                                    "DateValue ({@WorkDate}))) and {ado.intapplydate} <= DateAdd ('M'," & (Secondmon + IIf(x > 7, 2, 0)) & ",DateAdd ('D',-1 * day(DateValue ({@WorkDate})),DateValue ({@WorkDate}))) then {ado.amount}"
                         Dim fd3 As CrystalDecisions.CrystalReports.Engine.FormulaFieldDefinition
                         fd3 = .DataDefinition.FormulaFields.Item(x + 8)
                         ' Headings use MMM-yy. For the first bucket with WorkingDate in March, the
