@@ -140,7 +140,7 @@ Partial Public Class clsReport4
                                 strSQLString = " select a.entrydate,a.ddpoind,a.series,a.startingno,a.endingno,a.status," & _
                                " u1.alphacode as opr, u2.alphacode as spr, b.branchcode,b.dispatchentrydate" & _
                                " from DDPOstock a, DDPObranchstock b, users u1,users u2" & _
-                               " Where a.Auto = b.Auto And b.dispatchopr = u1.Code And b.dispatchspr = u2.Code and " & GetIsNullForSQL() & _
+                               " Where a.Auto = b.ddpoauto And b.dispatchopr = u1.Code And b.dispatchspr = u2.Code and " & GetIsNullForSQL() & _
                                "(a.status,0) =0  and b.dispatchentrydate between '" & GetDateStringForSQL(varStDate, False) & _
                                "' and '" & GetDateStringForSQL(varEnDate, False) & _
                                "'  and UPPER(a.series) between '" & strStSeries.ToUpper.Replace("'", "''") & _
