@@ -41,7 +41,7 @@ Partial Public Class clsReport4
                         strAgentname = tblmain.Rows(iCount)!agentname
                     End If
                     If iCount = 1 Then
-                        strAgentname = tblmain.Rows(iCount)!agentname
+                        mBranchName = tblmain.Rows(iCount)!agentname
                     End If
                 Next
 
@@ -70,7 +70,7 @@ Partial Public Class clsReport4
                 " from dailyAgent a,dailydepositTransaction b, dailytransactions c,AccountType at,Accounts ac " & _
                  " Where b.acno = ac.acno and at.Code =ac.Actype and UPPER(at.CurrencyCode) = UPPER(ac.CurrencyCode) and " & _
                  " a.Code = b.AgentCode And a.branchcode = b.branchcode and a.accountcode = c.acno and b.branchcode = c.branchcode " & _
-                 " and b.transactiondate = c.trndate and c.vouchertype = " & 96 & " And a.code between " & lngStAgent & " And " & lngEnAgent & " group by a.code,agentName,c.amount,AccountCode,at.AlphaCode,c.CurrencyCode,c.Trndate    "
+                 " and b.transactiondate = c.trndate and c.vouchertype = " & 96 & mSelectionString & " group by a.code,agentName,c.amount,AccountCode,at.AlphaCode,c.CurrencyCode,c.Trndate    "
             End If
 
             ' UNION ALL joins the working-date query and the earlier-dates query only when both
@@ -96,7 +96,7 @@ Partial Public Class clsReport4
                   " Where b.Acno = ac.acno  and at.code = ac.Actype and UPPER(at.CurrencyCode) = UPPER(ac.CurrencyCode)" & _
                   " and a.Code = b.AgentCode And a.branchcode = b.branchcode and a.accountcode = c.acno and b.branchcode = c.branchcode " & _
                   " and b.transactiondate = c.trndate and c.vouchertype = " & 96 & " and b.transactiondate between '" & GetDateStringForSQL(varStDate, False) & "' and '" & GetDateStringForSQL(varEnDate, False) & "' " & _
-                 " And a.code between " & lngStAgent & " And " & lngEnAgent & " group by a.code,agentName, c.amount ,AccountCode,at.AlphaCode,ac.CurrencyCode,C.TrnDate order by AlphaCode,Trndate "
+                 mSelectionString & " group by a.code,agentName, c.amount ,AccountCode,at.AlphaCode,ac.CurrencyCode,C.TrnDate order by AlphaCode,Trndate "
             End If
             dTableHist = New DataTable
             AddToLog("getAgentCommissionReport", strsql)
