@@ -229,11 +229,11 @@ Partial Public Class clsReport4
                 ' neither column. Each scalar subquery must return at most one row per account, or
                 ' the database rejects the whole query.
                 sSql = " select distinct am.acno,a.name, " _
-                     & " (select Amount from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno ) as CollTotAmt , " _
-                     & " (select Amount from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno ) as PayDuringPer , " _
+                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ) as CollTotAmt , " _
+                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ) as PayDuringPer , " _
                      & " (b.OpeningBalance +" _
-                     & " (select Amount from Accounts ac where CrDr< 4 and Status = 0 and Authorised = 1 )+ " _
-                     & " (select Amount from Accounts ac where CrDr > 4 and Status = 0 and Authorised = 1 ) ) as Balance " _
+                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ),0) - " _
+                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ),0) ) as Balance " _
                      & " from AccountType at, Accounts a LEFT OUTER JOIN MonthlyTransactions m ON a.acno = m.acno   " _
                      & " LEFT OUTER JOIN PPFMaster p ON a.acno = p.acno " _
                      & " LEFT OUTER JOIN AccountMaster am ON a.acno = am.acno " _
