@@ -118,6 +118,7 @@ Partial Public Class clsReport4
             ' When there are no rows, the method returns Nothing with blnData False, so callers
             ' must check blnData before using the result.
             If dt.Rows.Count = 0 Then
+                If obj.m_Report IsNot Nothing Then obj.m_Report.Close()
                 blnData = False
                 Return Nothing
             Else
@@ -259,7 +260,7 @@ Partial Public Class clsReport4
                     ' branch that paid it.
                     _SQL &= " and SalaryBagDetails.BranchCode=" & Branchid
                     ' Outstanding has no period, so its header shows a single date. That date is
-                    ' the working date here, but FromDate in the branch-range header below.
+                    ' the FromDate cut-off, here and in the branch-range header below.
                     If Type <> 2 Then
                         CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Salary Bag Employee " & _Type & " Transaction Report For " & _
                         "Branch: " & Branchid & " " & gBranchName & _
@@ -267,7 +268,7 @@ Partial Public Class clsReport4
                     " As on " & mworkingdate.ToString("dd-MMM-yyyy", New System.Globalization.CultureInfo("en-US"))
                     ElseIf Type = 2 Then
                         CType(obj.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Salary Bag Employee " & _Type & " Transaction Report For " & _
-                        "Branch: " & Branchid & " " & gBranchName & " As On Date  " & mworkingdate.ToString("dd-MMM-yyyy", New System.Globalization.CultureInfo("en-US"))
+                        "Branch: " & Branchid & " " & gBranchName & " As On Date  " & FromDate.ToString("dd-MMM-yyyy", New System.Globalization.CultureInfo("en-US"))
                     End If
                 End If
                 If Status = 1 Then
