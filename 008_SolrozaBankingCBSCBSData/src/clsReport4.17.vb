@@ -50,17 +50,21 @@ Partial Public Class clsReport4
                     sSql = sSql & " order by CommemoStockReceived.ReceivedDate "
                 End If
                 If status <> 1 Then
-                    ' This filter is on the stock detail table, so a receipt with no matching
-                    ' CommemoStockDtl row drops out when a single branch is asked for.
-                    sSql = sSql & " and CommemoStockDtl.BranchCode=" & Branchcode & " " & _
+                    ' This filter is on the receipt table, so a receipt with no matching
+                    ' CommemoStockDtl row still appears when a single branch is asked for.
+                    sSql = sSql & " and CommemoStockReceived.BranchCode=" & Branchcode & " " & _
                     "order by CommemoStockReceived.ReceivedDate"
                 End If
+            Else
+                Throw New Exception("Report template 9095 could not be loaded.")
             End If
             AddToLog("GetCommemorativeStockHo", sSql)
             dtLeger = OpenDataTable(sSql, "", True)
             ' The empty case returns before the data source is bound, so no blank report is
             ' produced.
             If dtLeger.Rows.Count = 0 Then
+                objCR.m_Report.Close()
+                objCR.m_Report.Dispose()
                 blnData = False : Return Nothing
             End If
             ' The template has one table, and the DataTable is pushed into it whole. Column names
@@ -83,6 +87,10 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The exception is wrapped with the method name and g_modName before it is rethrown to
             ' the caller.
+            If objCR.m_Report IsNot Nothing Then
+                objCR.m_Report.Close()
+                objCR.m_Report.Dispose()
+            End If
             Throw LANVOVEXError(ex, "GetCommemorativeStockHo", g_modName, True)
         End Try
     End Function
