@@ -49,6 +49,8 @@ Partial Public Class clsReport4
                               " DPMaster DPM ON UPPER(DPCM.DPID) = UPPER(DPM.DPID) " & _
                               " WHERE     (UPPER(clientType.LangId) = 'EN-US') AND (UPPER(CT.LangId) = 'EN-US') and " & GetIsNullForSQL() & "(dpcm.status,0)<>9  and CST.TerminalType=" & ClientType & " and UPPER(DPCM.DPID)='" & DPID.ToUpper().Replace("'", "''") & "' and DPCM.ClientID between " & FromClientCode & " and " & ToClientCode & _
                               "  and cst.trndate between '" & GetDateStringForSQL(FromDate, False) + "' and '" + GetDateStringForSQL(ToDate, False) + "' "
+            Else
+                Throw New Exception("Report template 9103 could not be loaded.")
             End If
             AddToLog("GetShareTrnStatement", SqlStr)
             rptDs = OpenDataTable(SqlStr, "", True)
