@@ -56,10 +56,10 @@ Partial Public Class clsReport4
 
 
                     ' This drops accounts that already hold at least nPDCRequired pending cheques
-                    ' dated up to the cut-off. Each detail row counts once. With nPDCRequired = 3,
+                    ' dated up to the cut-off, or of any date when there is no cut-off. Each detail row counts once. With nPDCRequired = 3,
                     ' an account with 4 such cheques is dropped and one with 2 stays.
                     If nPDCRequired > 0 Then
-                        StrSQLText = StrSQLText & " and PDCT.AcNo not in " & " (select PDCT1.AcNo from PDCTransaction PDCT1, PDCTransactionDet PDCTD1 where PDCT1.Auto=PDCTD1.PDCAuto and PDCTD1.ChequeDate < = '" & mmDate & "' and " & _
+                        StrSQLText = StrSQLText & " and PDCT.AcNo not in " & " (select PDCT1.AcNo from PDCTransaction PDCT1, PDCTransactionDet PDCTD1 where PDCT1.Auto=PDCTD1.PDCAuto and " & IIf(IsNothing(mmDate), "", "PDCTD1.ChequeDate < = '" & mmDate & "' and ") & _
                          GetIsNullForSQL() & "(PDCTD1.status,1)=1 " & _
                          " group by PDCT1.AcNo having count(PDCT1.AcNo) >= " & nPDCRequired & ") "
                     End If
@@ -90,18 +90,18 @@ Partial Public Class clsReport4
                               " Sum(ab.ReturnCheque) as ReturnCheque,SUM(ab.PendingCheque) as PendingCheque " & _
                               " from " & _
                               " (SELECT pdct.Auto,PDCT.AcNo,Accounts.Name, count(*) as TotalCheque, " & _
-                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and IsNull(d.status,1) = 3 ) as PaidCheque,  " & _
-                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and IsNull(d.status,1) = 5 ) as ReturnCheque, " & _
-                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and IsNull(d.status,1) = 1 ) as PendingCheque  " & _
+                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and " & GetIsNullForSQL() & "(d.status,1) = 3 ) as PaidCheque,  " & _
+                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and " & GetIsNullForSQL() & "(d.status,1) = 5 ) as ReturnCheque, " & _
+                              " (select count(*) from PDCTransactionDet d where d.PDCAuto = PDCT.Auto and " & GetIsNullForSQL() & "(d.status,1) = 1 ) as PendingCheque  " & _
                               " FROM  PDCTransaction PDCT Left Outer JOIN" & "    PDCTransactionDet PDCTD" & _
                               " ON PDCT.Auto = PDCTD.PDCAuto and " & GetIsNullForSQL() & "(PDCTD.status, 1) <> 9 and " & GetIsNullForSQL() & "(PDCT.status,0)<> 9 " & _
                               " LEFT OUTER JOIN Accounts ON PDCT.AcNo = Accounts.Acno " & _
-                              "   where PDCT.AcNo between  " & FromCode & " and " & ToCode & " and isnull(accounts.status,0) <>9 "
+                              "   where PDCT.AcNo between  " & FromCode & " and " & ToCode & " and " & GetIsNullForSQL() & "(accounts.status,0) <>9 "
                 ' The summary exclusion uses pending cheques of any date, whatever Frequency is.
                 If nPDCRequired > 0 Then
                     StrSQLText1 = StrSQLText1 & " and PDCT.AcNo not in " & _
                     "  (select  PDCT1.AcNo from PDCTransaction PDCT1, PDCTransactionDet PDCTD1" & _
-                     " where PDCT1.Auto=PDCTD1.PDCAuto and isnull(PDCTD1.status,1)=1 " & _
+                     " where PDCT1.Auto=PDCTD1.PDCAuto and " & GetIsNullForSQL() & "(PDCTD1.status,1)=1 " & _
                      "  group by PDCT1.AcNo having count(PDCT1.AcNo) >= " & nPDCRequired & ")  "
                 End If
                 ' The inner grouping includes pdct.Auto so that the per-header subqueries can be
@@ -172,13 +172,13 @@ Partial Public Class clsReport4
                 ' New counts status 1, Cancelled counts 9 and Matured counts 3, each with the
                 ' cheque date inside the inclusive range. Total counts status 1 at any date. Null
                 ' status counts as 0 here, so it falls in none of the columns. The comma join
-                ' keeps only headers that have an Accounts row. The dates here use the current
-                ' culture's month names.
+                ' keeps only headers that have an Accounts row. The dates here use the SQL date
+                ' string of the database type.
                 StrSQLText = " select ab.AcNo,ab.Name,sum(New) New,sum(Cancelled) Cancelled,sum(Matured) Matured,sum(total) as Total from " & _
                             " (select T.AcNo, Ac.Name " & _
-                            " ,(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=1 and A1.ChequeDate between '" & FromDate.ToString("dd-MMM-yyyy") & "' and '" & ToDate.ToString("dd-MMM-yyyy") & " ' ) New " & _
-                            ",(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=9 and A1.ChequeDate between '" & FromDate.ToString("dd-MMM-yyyy") & " ' and '" & ToDate.ToString("dd-MMM-yyyy") & " ' ) Cancelled " & _
-                            ",(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=3 and A1.ChequeDate between '" & FromDate.ToString("dd-MMM-yyyy") & " ' and '" & ToDate.ToString("dd-MMM-yyyy") & " ' ) Matured " & _
+                            " ,(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=1 and A1.ChequeDate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & " ' ) New " & _
+                            ",(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=9 and A1.ChequeDate between '" & GetDateStringForSQL(FromDate, False) & " ' and '" & GetDateStringForSQL(ToDate, False) & " ' ) Cancelled " & _
+                            ",(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=3 and A1.ChequeDate between '" & GetDateStringForSQL(FromDate, False) & " ' and '" & GetDateStringForSQL(ToDate, False) & " ' ) Matured " & _
                             ",(select count(*) from PDCTransactionDet A1 where A1.PDCAuto = T.Auto and " & GetIsNullForSQL() & "(A1.status,0)=1 )  Total" & _
                             " from PDCTransaction T, Accounts Ac " & _
                             " where T.acno=ac.acno and T.Acno between " & FromCode & " and " & ToCode & ") ab " & _
