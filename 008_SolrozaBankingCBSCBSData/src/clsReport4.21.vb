@@ -32,10 +32,11 @@ Partial Public Class clsReport4
         Try
             If objCallRpt.GetReport(9112, Enums.EnumClass.RptFileTypeEnum.CrystalReportFile, True) = True Then
                 Str1 = ""
-                ' The log is searched one day wider on each side than requested. For example, a
-                ' FromDate of day 10 and a ToDate of day 12 query day 9 to day 13. The header
-                ' below still shows the dates as passed.
-                Dim lFromDate = DateAdd(DateInterval.Day, -1, FromDate)
+                ' The log is searched over the requested dates. StatementDate holds the time of
+                ' printing, so a FromDate of day 10 and a ToDate of day 12 query from the start of
+                ' day 10 up to, not including, the start of day 13. The header below shows the
+                ' dates as passed.
+                Dim lFromDate = FromDate
                 Dim lToDate = DateAdd(DateInterval.Day, 1, ToDate)
                 ' A login at any branch other than head office is held to its own branch, whatever
                 ' Branchid says. Only head office may pick a branch. The chosen code is also
@@ -55,7 +56,7 @@ Partial Public Class clsReport4
                         & " FROM         StatementPrintLog SPL INNER JOIN  BranchMaster BM ON SPL.BranchCode = BM.Code LEFT OUTER JOIN " _
                         & " Accounts ON SPL.Acno = Accounts.Acno LEFT OUTER JOIN " _
                         & " Users ON SPL.BranchCode = Users.BranchCode AND SPL.Operator = Users.Code " _
-                        & " where SPL.StatementDate between '" & GetDateStringForSQL(lFromDate, False) & " ' and '" & GetDateStringForSQL(lToDate, False) & " '  " _
+                        & " where SPL.StatementDate >= '" & GetDateStringForSQL(lFromDate, False) & " ' and SPL.StatementDate < '" & GetDateStringForSQL(lToDate, False) & " '  " _
                         & " and SPL.Acno between " & FromACNo & " and " & ToACNo _
                         & " and  SPL.NodeId between " & FromNode & " and " & ToNode & ""
 
