@@ -72,9 +72,9 @@ Partial Public Class clsReport4
 
                 dtReport = OpenDataTable(mSql, "", True)
 
-                ' Basecode removes every '0' in the code, not only trailing ones, so "1200"
-                ' becomes "12" and "1020" also becomes "12". Only codes whose BRLF is 'B' (any
-                ' case) get summary rows, and they are processed in code order.
+                ' Basecode removes every '0' in the code; it serves only the "AF" test below (the
+                ' prefix is the code with its trailing zeros trimmed). Only codes whose BRLF is 'B'
+                ' (any case) get summary rows, and they are processed in code order.
                 sCurr = "select code,descr,BRLF,replace(code,'0','') as Basecode from imfcodemaster where UPPER(brlf)='B' order by code"
 
                 dtIMFDet = OpenDataTable(sCurr, "imfcodemaster", True)
@@ -85,12 +85,13 @@ Partial Public Class clsReport4
                     TotRecords = dtIMFDet.Rows.Count
                     For k = 0 To TotRecords - 1
                         If dtIMFDet.Rows(k).Item(3) <> "AF" Then
-                            mval = Trim(dtIMFDet.Rows(k).Item(3))
+                            mval = Trim(CStr(dtIMFDet.Rows(k).Item(0))).TrimEnd("0"c)
                         Else
                             mval = "AF"
                         End If
 
-                        ' This is a prefix match, so Basecode "12" picks every row whose code
+                        ' The prefix is the code with only its trailing zeros removed. This is a
+                        ' prefix match, so prefix "12" picks every row whose code
                         ' starts with "12". Summary rows from earlier passes are added to the same
                         ' table, so later passes can match them too.
                         dataRowassets = dtReport.Select("code like " & "'" & mval.ToUpper & "%'")
@@ -124,6 +125,7 @@ Partial Public Class clsReport4
             AddToLog("GetSectoralbalanceSheet", mSql)
             dtData = dtReport
             If dtData.Rows.Count = 0 Then
+                If rpt.m_Report IsNot Nothing Then rpt.m_Report.Close() : rpt.m_Report.Dispose()
                 blnData = False
                 Return Nothing
             End If
