@@ -135,9 +135,12 @@ Partial Public Class clsReport4
                 DirectCast(aReport1.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CRAEngine.TextObject).Text = gStrRepHeader
                 DirectCast(aReport1.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), CRAEngine.TextObject).Text = userid & " / " & terminalid
 
+                blnData = True
+                GetSupplementryAcVsClosingBal = aReport1.m_Report
+            Else
+                blnData = False
+                GetSupplementryAcVsClosingBal = Nothing
             End If
-            blnData = True
-            GetSupplementryAcVsClosingBal = aReport1.m_Report
         Catch ex As Exception
             ' The exception is wrapped with the method name and always rethrown. No report is
             ' returned on failure.
@@ -219,7 +222,7 @@ Partial Public Class clsReport4
 
 
     ''' <summary>
-    ''' Reads BullionStocks rows whose ValueDate falls in the inclusive period. This report alone
+    ''' Reads BullionStocks rows whose ValueDate falls in the inclusive period. This report
     ''' returns Nothing with blnData False when the report file cannot be loaded.
     ''' </summary>
     Public Function GetGoldStockGainLoss(ByRef blnData As Boolean, ByVal FromDate As Date, ByVal ToDate As Date, ByVal mworkingdate As Date, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
