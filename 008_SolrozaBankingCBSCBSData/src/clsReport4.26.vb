@@ -26,7 +26,7 @@ Partial Public Class clsReport4
             If objCallRpt.GetReport(9137, ENUMClass.RptFileTypeEnum.CrystalReport, True) = True Then
                 ' In customer mode, a status of 9 or 1 is built through a per-terminal temp table.
                 ' Every other combination uses the single direct query in the Else branch.
-                If iAccountCustomer = 2 Then
+                If iAccountCustomer = 2 And (acStatus = 9 Or acStatus = 1) Then
 
                     If acStatus = 9 Then
 
@@ -63,7 +63,7 @@ Partial Public Class clsReport4
                                  " SELECT C1.IsMember,A.OpeningDate,  A.BranchCode, A.Acno, A.Actype, A.BaseType, A.CustomerNumber, A.Name,  " & _
                                  " A.Status, A.OpeningBalance, A.ClosingDate,c1.Name AS CustName,  " & _
                                  " c1.code as Code,C1.TotalValueOfShares AS TotalValueOfShares,ISNULL(C1.NoofShares, 0) AS NoofShares,ISNULL( c1.MemberType,0) AS MemberType,(select sum(Amount) from LimitAccount where acno = a.acno and ISNULL(status,0) <> 9 and   ISNULL(todatint,0)=0) as LimitAmount,  " & _
-                                 " AT.AlphaCode AS ACTypeName, BM.Name AS BranchName, 1001   as LoginBranch,  1 as AcStatusType  ,c1.MemberNo,'Nominal' As MemberTypeDesc   " & _
+                                 " AT.AlphaCode AS ACTypeName, BM.Name AS BranchName, 1001   as LoginBranch,  1 as AcStatusType  ,c1.MemberNo,'Own' As MemberTypeDesc   " & _
                                  " from accounts a left outer join customer c1  on a.CustomerNumber = c1.code and a.BranchCode = c1.branchcode  " & IIf(sharetype <> 3, " and " & GetIsNullForSQL() & "(C1.Membertype, 0)=" & sharetype & "  ", "") & " ,   " & _
                                  " accounttype at,BranchMAster bm   where at.code = a.actype and at.currencycode = a.currencycode    " & _
                                  " and bm.code = a.branchcode   and a.customernumber Between " & sCustomerNo & " and " & eCustomerNo & " " & _
@@ -72,7 +72,7 @@ Partial Public Class clsReport4
                         ' it filters on ClosingDate, not on the opening date.
                         If Not pFromOpenDate Is Nothing And Not pToOpenDate Is Nothing Then
                             sSql = sSql & " a.ClosingDate BETWEEN '" & GetDateStringForSQL(CDate(pFromOpenDate), False) & "' AND '" & GetDateStringForSQL(CDate(pToOpenDate), False) & "'  and  "
-                            mstrParameter = mstrParameter & " From Opening Date " & CDate(pFromOpenDate).ToString("dd-MMM-yyyy", usCulture) & " To " & CDate(pToOpenDate).ToString("dd-MMM-yyyy", usCulture)
+                            mstrParameter = mstrParameter & " From Closing Date " & CDate(pFromOpenDate).ToString("dd-MMM-yyyy", usCulture) & " To " & CDate(pToOpenDate).ToString("dd-MMM-yyyy", usCulture)
                         End If
                         ' Keeps a customer only when the sum of two counts is zero: the customer's
                         ' own accounts of base type 4 or 5 that are not closed, plus the accounts
@@ -85,10 +85,10 @@ Partial Public Class clsReport4
                         ' uses the From/To branch range.
                         If Branchid <> HOBRANCHCODE Then
                             sSql = sSql & " and a.branchcode= " & Branchid & " "
-                            mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
+                            mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
                         Else
                             sSql = sSql & " and a.branchcode between  " & FromBranchCode & " and " & ToBranchCode & " "
-                            mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
+                            mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
                         End If
 
                         ' When sharetype is not 3, the share-type test sits in the join condition.
@@ -154,10 +154,10 @@ Partial Public Class clsReport4
 
                         If Branchid <> HOBRANCHCODE Then
                             sSql = sSql & " and a.branchcode= " & Branchid & " "
-                            mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
+                            mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
                         Else
                             sSql = sSql & " and a.branchcode between  " & FromBranchCode & " and " & ToBranchCode & " "
-                            mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
+                            mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
                         End If
                         sSql = sSql & "  And (ISNULL(a.MemberType ,0))<>0  "
 
@@ -245,10 +245,10 @@ Partial Public Class clsReport4
 
                     If Branchid <> HOBRANCHCODE Then
                         sSql = sSql & " and a.branchcode= " & Branchid & " "
-                        mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
+                        mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
                     Else
                         sSql = sSql & " and a.branchcode between  " & FromBranchCode & " and " & ToBranchCode & " "
-                        mstrParameter = mstrParameter & " For Branch " & Branchid & " " & gBranchName
+                        mstrParameter = mstrParameter & " From Branch " & FromBranchCode & " " & FromBranchName & " To " & ToBranchCode & " " & ToBranchName
                     End If
                     ' A row survives when either the surety customer or the account holder has a
                     ' non-zero member type. With share-type filtering in the joins, this also
