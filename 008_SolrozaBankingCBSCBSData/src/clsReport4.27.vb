@@ -333,9 +333,9 @@ Partial Public Class clsReport4
         Dim m_Report As New clsCallReport
         Dim sFromDate As Date
         Dim sToDate As Date
-        ' The query bounds are one day wider on each side than the dates shown in the title. A
-        ' From date of the 10th and a To date of the 12th search from the 9th to the 13th.
-        sFromDate = DateAdd(DateInterval.Day, -1, FromDate)
+        ' The query takes entries from the From date up to, not including, the day after the
+        ' To date. A From date of the 10th and a To date of the 12th search the 10th to the 12th.
+        sFromDate = FromDate
         sToDate = DateAdd(DateInterval.Day, +1, ToDate)
         Try
             'Set report
@@ -348,8 +348,8 @@ Partial Public Class clsReport4
                    " FROM         BranchMaster BM INNER JOIN " & _
                    " Users ON BM.Code = Users.BranchCode RIGHT OUTER JOIN " & _
                    " UsersDisableHistory UDH ON Users.AlphaCode = UDH.AlphaCode " & _
-                   " where UDH.EntryDate between '" & Me.GetDateStringForSQL(sFromDate, False) & _
-                          "' and '" & Me.GetDateStringForSQL(sToDate, False) & _
+                   " where UDH.EntryDate >= '" & Me.GetDateStringForSQL(sFromDate, False) & _
+                          "' and UDH.EntryDate < '" & Me.GetDateStringForSQL(sToDate, False) & _
                           "' and Users.code between " & Fromuser & " and " & ToUser & "  "
 
                 CType(m_Report.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = _
