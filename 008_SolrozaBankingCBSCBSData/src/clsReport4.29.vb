@@ -62,6 +62,9 @@ Partial Public Class clsReport4
                         strQuery.Append(" Union All " & strQueryAll.ToString)
                     End If
 
+                Else
+                    blnData = False
+                    Return Nothing
                 End If
                 ' Without a culture argument, "/" in the format is replaced by the current
                 ' culture's date separator. The later reports pass usCulture to keep "/".
