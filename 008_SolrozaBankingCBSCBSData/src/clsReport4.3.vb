@@ -87,6 +87,7 @@ Partial Public Class clsReport4
                 blndata = True
                 Return mCallReport.m_Report
             End If
+            blndata = False
             Return Nothing
         Catch ex As Exception
             ' Any error is wrapped with this method's name and module and rethrown to the caller.
@@ -151,7 +152,7 @@ Partial Public Class clsReport4
         Dim mRs As New DataTable
         Dim lsql As String = ""
         Try
-            If mCallReport.GetReport(189, EnumClass.RptFileTypeEnum.CrystalReport, True) = False Then Return Nothing
+            If mCallReport.GetReport(189, EnumClass.RptFileTypeEnum.CrystalReport, True) = False Then blndata = False : Return Nothing
             lsql = "select A.Acno,B.Name,A.TDLinkAccount,A.BalanceOver as MinBal," +
               " A.PeriodDaysForFD,A.PeriodMonthsForFD,A.MinBalForWithdrawal, A.Autorenewal," +
               "C.AlphaCode as Opr,D.AlphaCode as Sup,at.AlphaCode,at.CurrencyCode" +
