@@ -58,6 +58,8 @@ Partial Public Class clsReport4
                          " and CPCSB.CPCSAcNo between " & FromACNo & " and " & ToACNo & ""
 
                 End If
+            Else
+                Throw New ApplicationException("Report 9154 could not be loaded.")
             End If
 
             ' The SQL is logged before it runs, so a failing query is still recorded.
@@ -130,6 +132,8 @@ Partial Public Class clsReport4
                          " WHERE     (BYearwiese.FinancialYear = " & CurrentYear & ") and BYearwiese.BranchCode between " & FromBranch & " and " & ToBranch & " and Zones.Code=" & Zone & ")a, " & _
                          " (select branchcode,financialyear,acno,allocatedamt from budgetyearwise where financialyear=" & oldfinanicalyear & " and BranchCode between " & FromBranch & " and " & ToBranch & ")b " & _
                          " where  a.branchcode = b.branchcode And a.acno = b.acno"
+            Else
+                Throw New ApplicationException("Report 9156 could not be loaded.")
             End If
 
             AddToLog("GetBudgetYearwise", strsql)
