@@ -195,7 +195,7 @@ Partial Public Class clsReport4
                                  " 0 AS vdrcash,0 AS vdrclg,COUNT(M.amount) As vdrtrf   " & _
                                 " From " & tablename & "  M,Accounts AM  ,glpl g   Where M.Acno=AM.Acno And M.AcType=AM.AcType And  " & _
                                 "   TrnDate = '" & GetDateStringForSQL(FDate, False) & "'  and UPPER(AM.CurrencyCode) = '" & currencycode.ToUpper.Replace("'", "''") & "' and  " & _
-                                "   crdr=6 AND M.AcType =1 AND " & GetIsNullForSQL() & "(m.Status,0)=0 AND M.Type=3 AND   " & _
+                                "   crdr=6 AND " & GetIsNullForSQL() & "(m.Status,0)=0 AND M.Type=3 AND   " & _
                                 " M.amount<>0 AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2  " & _
                                 " and m.acno between " & OFACNo & " and " & OTACNo & "  and g.acno=m.acno and g.accountnature=5  "
                 If mBranch <> HOBRANCHCODE Then
@@ -208,7 +208,7 @@ Partial Public Class clsReport4
                                  " 0 AS vdrcash,0 AS vdrclg,COUNT(M.amount) As vdrtrf   " & _
                                 " From " & tablename & "  M,Accounts AM ,ConstituentBank CB   Where M.Acno=AM.Acno And M.AcType=AM.AcType And  " & _
                                 "   TrnDate = '" & GetDateStringForSQL(FDate, False) & "'  and UPPER(AM.CurrencyCode) = '" & currencycode.ToUpper.Replace("'", "''") & "' and  " & _
-                                "   crdr=6 AND M.AcType =1 AND " & GetIsNullForSQL() & "(m.Status,0)=0 AND M.Type=3 AND   " & _
+                                "   crdr=6 AND " & GetIsNullForSQL() & "(m.Status,0)=0 AND M.Type=3 AND   " & _
                                 " M.amount<>0 AND M.authorised=1 AND " & GetIsNullForSQL() & "(FriTransIndicator,0)<2  " & _
                                 " and m.acno between " & CFACNO & " and " & CTACNo & "   and cb.acno=m.acno  "
                 If mBranch <> HOBRANCHCODE Then
