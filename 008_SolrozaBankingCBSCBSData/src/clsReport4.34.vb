@@ -54,18 +54,18 @@ Partial Public Class clsReport4
                 ' interest applied in the period, and an active limit line above pMaxDrPower
                 ' inside the security code range.
                 sql = sql & " from accounts a,accounttype Actyp, " & _
-                           " (select  Acno,max(rate1) as Rate1 from intratemaster where ratetype = 2 and isnull(rate1,0) <>0 and endingdate >='" & _
+                           " (select  Acno,max(rate1) as Rate1 from intratemaster where ratetype = 2 and " & GetIsNullForSQL() & "(rate1,0) <>0 and endingdate >='" & _
                            GetDateStringForSQL(FromDate, False) & "' group by acno) n, " & _
                            " (select a.Acno,sum(drinterest) as TotalInt from intapplieddetails a, limitaccount l  " & _
                            " where  a.acno = l.acno and l.status <> 9 and " & _
                            " a.IntApplyDate >= case when l.SanctionDate >= '" & GetDateStringForSQL(FromDate, False) & "' then l.SanctionDate else '" & _
-                           GetDateStringForSQL(ToDate, False) & "' end  and IntTodate<= '" & GetDateStringForSQL(ToDate, False) & "'  " & _
-                           " and isnull(l.todatint,0) = 0 and l.drawingpower > " & pMaxDrPower & _
-                           " and isnull(l.SecurityCode,0) between " & pFromSecurityCode & " and " & pToSecurityCode & _
+                           GetDateStringForSQL(FromDate, False) & "' end  and IntTodate<= '" & GetDateStringForSQL(ToDate, False) & "'  " & _
+                           " and " & GetIsNullForSQL() & "(l.todatint,0) = 0 and l.drawingpower > " & pMaxDrPower & _
+                           " and " & GetIsNullForSQL() & "(l.SecurityCode,0) between " & pFromSecurityCode & " and " & pToSecurityCode & _
                            " group by a.acno) o, " & _
-                           " (select l.Acno,sum(l.amount) as Limit,sum(l.drawingpower) as DPower  from limitaccount l where isnull(l.status,0)<>9   " & _
-                           " and isnull(l.todatint,0) = 0 and l.drawingpower > " & pMaxDrPower & _
-                           " and isnull(l.SecurityCode,0) between " & pFromSecurityCode & " and " & pToSecurityCode & _
+                           " (select l.Acno,sum(l.amount) as Limit,sum(l.drawingpower) as DPower  from limitaccount l where " & GetIsNullForSQL() & "(l.status,0)<>9   " & _
+                           " and " & GetIsNullForSQL() & "(l.todatint,0) = 0 and l.drawingpower > " & pMaxDrPower & _
+                           " and " & GetIsNullForSQL() & "(l.SecurityCode,0) between " & pFromSecurityCode & " and " & pToSecurityCode & _
                            " group by l.acno) m " & _
                            " where a.acno=m.acno and a.acno=n.acno and a.acno =o.acno and  " & _
                            " a.basetype = 4 and a.status <> 9 " & _
@@ -83,11 +83,11 @@ Partial Public Class clsReport4
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' Drawing power becomes the average of every new value logged for field 15 of
                     ' table 235 since FromDate.
-                    sql = "update " & tmpTable & " z set z.dpower = (Select c.Limit From (" & _
+                    sql = "update " & tmpTable & " z set z.dpower = NVL((Select c.Limit From (" & _
                           "select c.acno,sum(cast(newvalue as money)) as TotalLmt ,avg(cast (newvalue as Money)) as Limit from changehistory c," & tmpTable & " t where " & _
                           " c.acno=t.acno and tablecode = 235 And fieldcode = 15  and corrdate >='" & _
                           GetDateStringForSQL(FromDate, False) & "' group by c.acno) " & _
-                          "c  where z.acno = c.acno)"
+                          "c  where z.acno = c.acno), z.dpower)"
                     ExecuteQuery(sql, True, 180)
                 Else
                     ' This join form changes only accounts that have a field-15 change since
@@ -102,11 +102,11 @@ Partial Public Class clsReport4
 
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' Limit is averaged in the same way from field-10 changes.
-                    sql = "update " & tmpTable & " z set Limit = (Select c.limit From (" & _
+                    sql = "update " & tmpTable & " z set Limit = NVL((Select c.limit From (" & _
                          "select c.acno,sum(cast(newvalue as money)) as TotalLmt ,avg(cast (newvalue as Money)) as Limit from changehistory c," & tmpTable & " t where " & _
                          " c.acno=t.acno and tablecode = 235 And fieldcode = 10  and corrdate >='" & _
                          GetDateStringForSQL(FromDate, False) & "' group by c.acno) " & _
-                         "c  where z.acno = c.acno) "
+                         "c  where z.acno = c.acno), z.Limit) "
                     ExecuteQuery(sql, True, 180)
                 Else
                     sql = "update " & tmpTable & " set Limit = c.limit from " & tmpTable & " t , (" & _
@@ -263,11 +263,13 @@ Partial Public Class clsReport4
                 If DBType = DataBaseTypeEnum.Oracle Then
                     ' Each row gets a unique key column, auto. On Oracle the values come from this
                     ' sequence inside the loop below; on SQL Server they come from the identity.
-                    sql = " alter table " & tmpTable & " (add auto Number(10));"
+                    sql = " alter table " & tmpTable & " add (auto Number(10))"
                     ExecuteQuery(sql, False, 180)
-                    sql = " alter table " & tmpTable & " add constraint " & "pk_" & tmpTable & " primary key (auto);"
+                    sql = " update " & tmpTable & " set auto = -rownum"
                     ExecuteQuery(sql, False, 180)
-                    sql = "Create SEQUENCE SEQ_" & tmpTable & " START WITH 0 MAXVALUE 999999999999999999999999999  MINVALUE 0  NOCYCLE  NOCACHE  NOORDER; "
+                    sql = " alter table " & tmpTable & " add constraint " & "pk_" & tmpTable & " primary key (auto)"
+                    ExecuteQuery(sql, False, 180)
+                    sql = "Create SEQUENCE SEQ_" & tmpTable & " START WITH 0 MAXVALUE 999999999999999999999999999  MINVALUE 0  NOCYCLE  NOCACHE  NOORDER"
                     ExecuteQuery(sql, False, 180)
                 Else
                     sql = " alter table " & tmpTable & " add auto int identity(1,1) not null;"
@@ -278,12 +280,11 @@ Partial Public Class clsReport4
                 sql = " select * from " & tmpTable & " order by acno,enddate"
                 rsCC = OpenDataTable(sql, rsCC, tmpTable, False)
                 ' Rows must arrive ordered by acno then enddate: each row's end is taken from the
-                ' next row of the same account. The Short index limits the table to 32,767 rows,
-                ' and a larger count makes the conversion overflow. With change dates D1 < D2, the
-                ' first row runs from FromDate to D2 and the second from D2 to ToDate.
-                For i1 As Short = 0 To CType(rsCC.Rows.Count - 1, Short)
+                ' next row of the same account. The index is an Integer. With change dates
+                ' D1 < D2, the first row runs from FromDate to D2 and the second from D2 to ToDate.
+                For i1 As Integer = 0 To rsCC.Rows.Count - 1
                     ' A segment never starts before the account was opened.
-                    If (CType(rsCC.Rows(i1)("openingdate"), Date) > FromDate) Then
+                    If (CType(rsCC.Rows(i1)("openingdate"), Date) > CType(rsCC.Rows(i1)("stdate"), Date)) Then
                         rsCC.Rows(i1)("stdate") = rsCC.Rows(i1)("openingdate")
                     End If
                     ' When the next row belongs to the same account, this row ends at the next
@@ -341,7 +342,7 @@ Partial Public Class clsReport4
     ''' </summary>
     Function GetFDACMin() As DataTable
         Try
-            Dim sql1 As String = "select min(code) as code from accounttype where basetype=6 and SchemeNature='F' or SchemeNature='R' "
+            Dim sql1 As String = "select min(code) as code from accounttype where basetype=6 and (SchemeNature='F' or SchemeNature='R') "
             Return OpenDataTable(sql1, "accounttype", True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetFDACMin", g_modName, True)
@@ -352,7 +353,7 @@ Partial Public Class clsReport4
     ''' </summary>
     Function GetFDACMax() As DataTable
         Try
-            Dim sql1 As String = "select max(code) as code from accounttype where basetype=6 and SchemeNature='F' or SchemeNature='R'"
+            Dim sql1 As String = "select max(code) as code from accounttype where basetype=6 and (SchemeNature='F' or SchemeNature='R')"
             Return OpenDataTable(sql1, "accounttype", True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetFDACMax", g_modName, True)
