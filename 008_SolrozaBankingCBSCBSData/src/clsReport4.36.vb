@@ -60,7 +60,7 @@ Partial Public Class clsReport4
                          " and DISC.BranchCode=" & CInt(mbranchcode) & "  " & _
                          " and SecurityNature.code between " & FSecNature & " and " & TsecNature & _
                           "  and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 " & _
-                         " or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate < '" & GetDateStringForSQL(ToDate, False) & "')) "
+                         " or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate > '" & GetDateStringForSQL(ToDate, False) & "')) "
 
                 ' balance is the closing balance on ToDate. Failing that, it is the opening
                 ' balance of the first later balances row. Failing both, it is the account's
@@ -75,7 +75,7 @@ Partial Public Class clsReport4
                     strSubsql = " SELECT DISC.Acno, DISC.DisbNo, DISC.DisbDate, DISC.DisbAmount, DISC.ActualDate, DISC.ActualAmount, DISC.Operator, DISC.Supervisor, DISC.Authorised, " & _
                              " DISC.BranchCode, DISC.UsedAmount, AC.Name, U.AlphaCode AS OPR, U1.AlphaCode AS SPR, la.SecurityCode, SecurityNature.Descr AS SecNature, " & _
                              GetIsNullForSQL() & " ((select closingbalance from balances where  trndate ='" & GetDateStringForSQL(ToDate, False) & "' and acno = disc.acno), " & _
-                             GetIsNullForSQL() & " ((select top 1 openingbalance from balances where trndate >'" & GetDateStringForSQL(ToDate, False) & "' and acno =disc.acno),ac.openingbalance)) as balance,"
+                             GetIsNullForSQL() & " ((select top 1 openingbalance from balances where trndate >'" & GetDateStringForSQL(ToDate, False) & "' and acno =disc.acno order by trndate),ac.openingbalance)) as balance,"
                 End If
 
 
@@ -112,7 +112,7 @@ Partial Public Class clsReport4
                                " AND (la.Status <> 9) AND (DISC.BranchCode = " & CInt(mbranchcode) & ")" & _
                                 " AND  (SecurityNature.Code BETWEEN " & FSecNature & " and " & TsecNature & ")" & _
                                " and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 " & _
-                               " or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate < '" & GetDateStringForSQL(ToDate, False) & "')) "
+                               " or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate > '" & GetDateStringForSQL(ToDate, False) & "')) "
 
                 ' The as-on date uses the current culture's default format, while the range dates
                 ' are fixed to dd/MM/yyyy.
@@ -145,57 +145,57 @@ Partial Public Class clsReport4
             Dim Maxslab As Double = 0.0
 
             ' p1..p8 pass through unsorted in the caller's order. Each value becomes text through
-            ' ToString under the current culture.
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p1").Text = Amt1.ToString
+            ' ToString under the invariant culture.
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p1").Text = Amt1.ToString(CultureInfo.InvariantCulture)
 
             If Maxslab < Amt1 Then
 
                 Maxslab = Amt1
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p2").Text = Amt2.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p2").Text = Amt2.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt2 Then
 
                 Maxslab = Amt2
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p3").Text = Amt3.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p3").Text = Amt3.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt3 Then
 
                 Maxslab = Amt3
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p4").Text = Amt4.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p4").Text = Amt4.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt4 Then
 
                 Maxslab = Amt4
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p5").Text = Amt5.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p5").Text = Amt5.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt5 Then
 
                 Maxslab = Amt5
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p6").Text = Amt6.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p6").Text = Amt6.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt6 Then
 
                 Maxslab = Amt6
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p7").Text = Amt7.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p7").Text = Amt7.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt7 Then
 
                 Maxslab = Amt7
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p8").Text = Amt8.ToString
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p8").Text = Amt8.ToString(CultureInfo.InvariantCulture)
             If Maxslab < Amt8 Then
 
                 Maxslab = Amt8
             End If
 
-            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p9").Text = IIf(Maxslab < Amt9, Amt9, Maxslab)
+            c.m_Report.OpenSubreport("LoanDisbursementSummaryNewA4").DataDefinition.FormulaFields("p9").Text = CDbl(IIf(Maxslab < Amt9, Amt9, Maxslab)).ToString(CultureInfo.InvariantCulture)
 
 
             CType(c.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
