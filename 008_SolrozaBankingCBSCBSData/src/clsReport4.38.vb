@@ -115,7 +115,7 @@ Partial Public Class clsReport4
                             " , owr.NoOfRec as NoOutward " & _
                             " , iwr.NoOfRec as NoInward, Lanvovex_MonthsBetween('" & GetDateStringForSQL(FromDate, False) & "',to_date('" & GetDateStringForSQL(ToDate, False) & "')+ 1) as StockMonTotal," & _
                             "  NoSub.StockSubmitted as  StockNotSubmitted " & _
-                               ", ' ' as MonStock ,cast(0 as Decimal) as Product , cast(0 as Decimal) as AvgBal, " & _
+                               ", ' ' as MonStock ,cast(0 as number) as Product , cast(0 as number) as AvgBal, " & _
                             " a.CurrencyCode ,SecurityNature.Descr as SecurityNature" & _
                             ", amt.amount  as Crtotal ,bal.noofrec as AcCrNoDay, ins.insuranceamount , ins1.renewaldate as InsuranceDate " & _
                             "FROM " & _
@@ -134,7 +134,7 @@ Partial Public Class clsReport4
                                " and m.acno between " & FromACNo & " and " & ToACNo & " and m.crdr < 4 " & _
                                " and m.status = 0 and m.authorised = 1 and m.type < 26 and m.BranchCode = " & mbranchcode & _
                                " group by acno union all  " & _
-                               " select Acno, nvl(Sum(nvl(Amount,0)),0) as Amount from DailyTransactions m  where m.TrnDate between '" & GetDateStringForSQL(ToDate, False) & "'  and '" & GetDateStringForSQL(ToDate, False) & "'" & _
+                               " select Acno, nvl(Sum(nvl(Amount,0)),0) as Amount from DailyTransactions m  where m.TrnDate between '" & GetDateStringForSQL(ToDate, False) & "'  and '" & GetDateStringForSQL(ToDate, False) & "'" & IIf(mtype = "DailyTransactions", " and 1 = 0", "") & _
                                " and m.acno between " & FromACNo & " and " & ToACNo & " and m.crdr < 4 and m.status = 0 and m.authorised = 1 and m.type < 26 and m.BranchCode = " & mbranchcode & " group by acno)a" & _
                                " group by acno) amt on amt.acno = a.acno" & _
                                " left outer join (select Acno, nvl(sum(amount),0) as Amount, nvl(Count(amount),0)  as NoOfRec from OutwardReturn " & _
@@ -188,14 +188,15 @@ Partial Public Class clsReport4
                     ", NoSub.StockSubmitted as  StockNotSubmitted " & _
                     ",InsuranceAmount=(select top 1 InsuranceAmount from insurancemaster where acno=a.acno order by InsuranceDate desc)  " & _
                     " ,InsuranceDate=(select top 1 renewaldate from insurancemaster where acno=a.acno order by renewaldate desc) " & _
-                     ", ' ' as MonStock ,cast(0 as Decimal) as Product , cast(0 as Decimal) as AvgBal," & _
+                     ", ' ' as MonStock ,cast(0 as money) as Product , cast(0 as money) as AvgBal," & _
                     "a.CurrencyCode ,SecurityNature.Descr as SecurityNature " & _
                     " , Crtotal = ( select isnull((select Sum(Isnull(Amount,0)) "
                     ' Crtotal counts only credits, meaning crdr below 4, status 0, authorised 1
                     ' and type below 26, from the chosen transaction table. The next line adds the
-                    ' same kind of credits from DailyTransactions dated on ToDate.
+                    ' same kind of credits from DailyTransactions dated on ToDate, unless the chosen
+                    ' table is already DailyTransactions.
                     STR = STR & " from " & mtype & " m where   m.TrnDate between '" & FromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and m.acno =a.acno  and m.crdr < 4   and m.status = 0 and m.authorised = 1 and m.type < 26 and m.BranchCode = " & mbranchcode & "  ),0)"
-                    STR = STR & " +   isnull((select Sum(Isnull(Amount,0))  from DailyTransactions m  where   m.TrnDate between '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and m.acno =a.acno  and m.crdr < 4   and m.status = 0 and m.authorised = 1 and m.type < 26 and m.BranchCode = " & mbranchcode & " ),0)  ) " & _
+                    STR = STR & " +   isnull((select Sum(Isnull(Amount,0))  from DailyTransactions m  where   m.TrnDate between '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and m.acno =a.acno  and m.crdr < 4   and m.status = 0 and m.authorised = 1 and m.type < 26 and m.BranchCode = " & mbranchcode & IIf(mtype = "DailyTransactions", " and 1 = 0", "") & " ),0)  ) " & _
                     " , AcCrNoDay = ( select top 1   Count(*)  from Balances where acno = a.acno and trndate between '" & FromDate.ToString(SQLDATEFORMAT(False)) & "' and '" & ToDate.ToString(SQLDATEFORMAT(False)) & "' and ClosingBalance >=0   and  branchCode = " & mbranchcode & "  )  " & _
                     " into " & tablename & _
                     " FROM  Accounts AS A left Outer join (select a.acno, datediff(m,'" & FromDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(d,1,'" & ToDate.ToString(SQLDATEFORMAT(False)) & "'))- count(s.trndate) as StockSubmitted from StockTransaction s ,Accounts a " & _
