@@ -56,7 +56,7 @@ Partial Public Class clsReport4
                             ",at.AlphaCode,at.CurrencyCode, (select * from (select Disbdate from  DisbursementSchedule S where s.acno=b.acno and s.actualamount>0) where rownum < 2) as DisbDate " & _
                             "from SuretyMaster A,SuretyAccount B,Accounts C,AccountType at, AccountMaster D, Customer E " & _
                             "where at.Code = C.Actype and UPPER(at.CurrencyCode) = UPPER(C.CurrencyCOde) and A.Auto=B.SuretyCode and " & _
-                            "A.CustNo=E.Code and B.AcNo=C.Acno and C.AcNo=D.AcNo and B.AcNo=D.AcNo and NVL(a.Status,0)<>9 and nvl(c.status,0) <> 9" & _
+                            "A.CustNo=E.Code and B.AcNo=C.Acno and C.AcNo=D.AcNo and B.AcNo=D.AcNo and NVL(a.Status,0)<>9 and NVL(b.Status,0)<>9 and nvl(c.status,0) <> 9" & _
                             " " & sSql
                     Else
                         whereclause = "select A.Auto as SuretyNo,A.CustNo as SurCustNo, E.Name as SuretyName," & _
@@ -68,7 +68,7 @@ Partial Public Class clsReport4
                             ",(Select top 1 EffectiveDate From limitaccount F where F.AcNo=B.AcNo and IsNull(F.Status,0)<>9 ) as LimitDate  " & _
                             " from SuretyMaster A,SuretyAccount B,Accounts C,AccountType at, AccountMaster D, Customer E " & _
                             "where at.Code = C.Actype and UPPER(at.CurrencyCode) = UPPER(C.CurrencyCOde) and A.Auto=B.SuretyCode and " & _
-                            "A.CustNo=E.Code and B.AcNo=C.Acno and C.AcNo=D.AcNo and B.AcNo=D.AcNo and IsNull(a.Status,0)<>9 and isnull(c.status,0) <> 9" & _
+                            "A.CustNo=E.Code and B.AcNo=C.Acno and C.AcNo=D.AcNo and B.AcNo=D.AcNo and IsNull(a.Status,0)<>9 and IsNull(b.Status,0)<>9 and isnull(c.status,0) <> 9" & _
                             " " & sSql
                     End If
 
@@ -93,7 +93,7 @@ Partial Public Class clsReport4
                     End If
                     If DBType = DataBaseTypeEnum.ORACLE Then
                         whereclause = "select A.Auto as SuretyNo,A.CustNo as SurCustNo, E.Name as SuretyName,B.BranchCode," & _
-                            "C.CustomerNumber,B.AcNo, E.MemberNo,NVL(E.ResAddress1,'') Addr1, NVL(E.ResAddress2,'') Addr2, NVL(E.ResAddress3,'') Addr3,NVL(E.ResCity,'') City,case E.ResPin when null then '' when 0 then '' else cast(E.ResPin as varchar) end PinCode, " & _
+                            "C.CustomerNumber,B.AcNo, E.MemberNo,NVL(E.ResAddress1,'') Addr1, NVL(E.ResAddress2,'') Addr2, NVL(E.ResAddress3,'') Addr3,NVL(E.ResCity,'') City,case E.ResPin when null then '' when 0 then '' else to_char(E.ResPin) end PinCode, " & _
                             " C.Name as PartyName,NVL(D.PendingClg, 0) +NVL(D.DraftClg,0) +NVL(D.ClearBalance,0)  as Balance, " & _
                             "(Select Sum(F.Amount)  From limitaccount F where F.AcNo=B.AcNo and NVL(F.Status,0)<>9 Group by F.AcNo) as LimitAmt" & _
                             ",at.AlphaCode,at.CurrencyCode, (select * from (select Disbdate from  DisbursementSchedule S where s.acno=b.acno and s.actualamount>0) where rownum < 2) as DisbDate " & _
