@@ -55,7 +55,7 @@ Partial Public Class clsReport4
                            " PenRate = (Select Top 1 Rate1 from IntRateMaster where acno = a.acno and RateType = 3 ) "
                 End If
                 ' Each ANSI join binds to the table just before it in the comma list (c, then Ac,
-                ' then l, then d), so its ON clause can only use that table. Reordering the FROM
+                ' then l), so its ON clause can only use that table. Reordering the FROM
                 ' list breaks them. Only accounts with base type 4 or 5, a status other than 9 and
                 ' Authorised null or 0 are kept, and all three ranges are inclusive. The join to
                 ' DisbursementSchedule repeats an account once per schedule row, and the DISTINCT
@@ -74,7 +74,7 @@ Partial Public Class clsReport4
                " left Outer Join ( " & GetSubQueryForLangDesc("SecurityNature", "Descr", "Descr1", "Code") & ") sn On l.SecurityCode = sn.code " & _
                " left Outer Join ( " & GetSubQueryForLangDesc("LimitNature", "Descr", "Descr1", "Code") & ") ln On l.LimitNature = ln.code  " & _
                " left outer join DisbursementSchedule d on l.acno = d.acno" & _
-               " left Outer Join LoanDetails ld     on d.acno = ld.acno,AccountType at    " & _
+               " left Outer Join LoanDetails ld     on l.acno = ld.acno,AccountType at    " & _
                "  where " & GetIsNullForSQL() & "(a.status,0) <> 9 and " & GetIsNullForSQL() & "(a.Authorised,0) = 0" & _
                " and a.baseType in (4,5)  " & _
                " and a.customerNumber = c.code  " & _
