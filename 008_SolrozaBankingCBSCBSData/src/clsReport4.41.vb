@@ -53,6 +53,10 @@ Partial Public Class clsReport4
             ' An empty result, or a template that failed to load, returns Nothing with blnData
             ' False. Callers must check blnData before using the document.
             If dtRpt.Rows.Count = 0 Then
+                If objCallRpt.m_Report IsNot Nothing Then
+                    objCallRpt.m_Report.Close()
+                    objCallRpt.m_Report.Dispose()
+                End If
                 blnData = False
                 Return Nothing
             End If
@@ -122,16 +126,16 @@ Partial Public Class clsReport4
                 dblOpBal = CDbl(IIf(IsDBNull(dtOpBal.Rows(0)("OpeningBalance")), 0, dtOpBal.Rows(0)("OpeningBalance")))
             End If
             dtCur = pEffStDt
-            Do While dtCur <= CDate(dtAccounts.Rows(0)("OpeningDate"))
-                arrBal(dtCur.Month, dtCur.Day) = 0
+            Do While dtCur <= pEffEndDt
+                ' Every day of the range starts at the opening balance, or at the account's clear
+                ' balance when no opening-balance row comes back. Days up to the opening date are
+                ' then zeroed, and later transaction rows overwrite these cells.
+                arrBal(Month(dtCur), dtCur.Day) = CDec(dblOpBal)
                 dtCur = dtCur.AddDays(1)
             Loop
             dtCur = pEffStDt
-            Do While dtCur <= pEffEndDt
-                ' Every day of the range starts at the opening balance, or at the account's clear
-                ' balance when no opening-balance row comes back. Later transaction rows overwrite
-                ' these cells.
-                arrBal(Month(dtCur), dtCur.Day) = CDec(dblOpBal)
+            Do While dtCur <= CDate(dtAccounts.Rows(0)("OpeningDate"))
+                arrBal(dtCur.Month, dtCur.Day) = 0
                 dtCur = dtCur.AddDays(1)
             Loop
             If dtTrans IsNot Nothing AndAlso dtTrans.Rows.Count > 0 Then
