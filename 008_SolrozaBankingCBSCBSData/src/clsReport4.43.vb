@@ -310,8 +310,8 @@ Partial Public Class clsReport4
                                   " Left Outer Join (Select Acno, NVL(Sum(ActualAmount),0) as DisbursementNew From DisbursementSchedule Where DisbDate > '" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' group by Acno) DS1 on DS1.Acno = a.acno " & _
                               " left outer join (select AcNo,NVL(sum(DueInterest),0) OverDueInterest1 from trnloandetails where Trndate <= '" & GetDateStringForSQL(LDate, False) & "' group by AcNo) OverDuePrin1 on a.AcNo = OverDuePrin1.AcNo " & _
                               " where Basetype in (4,5) and (a.status <> 9 and a.openingdate <= '" & GetDateStringForSQL(LDate, False) & "' or (a.closingdate > '" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' and a.status = 9)) and " & _
-                              " (select NVL((select NVL(closingbalance,0) from balances where acno=a.Acno and a.branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & _
-                              "'), NVL(( Select * From (select openingbalance from balances where acno=a.acno and a.openingdate <> trndate  and a.branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' order by trndate)Where RowNum<=1), (select openingbalance from accounts where acno=a.acno)))) as closingbalance < 0 and not " & _
+                              " NVL((select NVL(closingbalance,0) from balances where acno=a.Acno and a.branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & _
+                              "'), NVL(( Select * From (select openingbalance from balances where acno=a.acno and a.openingdate <> trndate  and a.branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' order by trndate)Where RowNum<=1), (select openingbalance from accounts where acno=a.acno))) < 0 and not " & _
                               "((NVL(LM.LimitPrincipal,0)-NVL(OSPrinc.OSPrinciple,0)) = 0 and NVL(DS.Disbursement,0) = 0 and NVL(Trn.TrnAmount,0)=0 and (NVL(OverDuePrin1.OverDueInterest1,0)-NVL(TrnPrin.RecInterest,0))=0 and (NVL(OverDuePrin.OverDuePrinciple,0)-NVL(TrnPrin.RecPrinciple,0))=0) "
                             ' Accounts without a code at the level being reported are left out; a
                             ' NULL code counts as 0.
@@ -409,7 +409,7 @@ Partial Public Class clsReport4
                                      " left outer Join AccountMaster AM on a.acno = AM.acno " & _
                                      " left outer Join LimitAccount LM on a.acno = LM.acno " & _
                                      " Left Outer Join " & GetSubQueryForLang1("SecurityNature", langName) & " on LM.SecurityCode = SecurityNature.Code " & _
-                                     " Left Outer Join (Select Acno, ClosingBalance From Accounts A, Balance b where a.acno = b.acno and a.basetype in (4,5) and Trndate = (Select Max(TrnDate) From balances where Acno = a.acno and trndate <= '" & GetDateStringForSQL(DBFirstMonthDate, False) & "')) bal on bal.acno = a.acno" & _
+                                     " Left Outer Join (Select b.Acno, b.ClosingBalance From Accounts A, Balances b where a.acno = b.acno and a.basetype in (4,5) and b.Trndate = (Select Max(TrnDate) From balances where Acno = a.acno and trndate <= '" & GetDateStringForSQL(DBFirstMonthDate, False) & "')) bal on bal.acno = a.acno" & _
                                      " Left Outer Join (Select Acno, nvl(Sum(DisbAmount),0) as Disbursement From DisbursementSchedule " & _
                                      " Where DisbDate between '" & GetDateStringForSQL(DBFirstMonthDate, False) & _
                                      "' and ' " & GetDateStringForSQL(mDate, False) & " ' group by Acno) DS on DS.Acno = a.acno " & _
@@ -516,11 +516,11 @@ Partial Public Class clsReport4
                                    " left outer join (select AcNo,NVL(sum(DueInterest),0) OverDueInterest1 from trnloandetails where Trndate <= '" & GetDateStringForSQL(LDate, False) & "' group by AcNo) OverDuePrin1 on a.AcNo = OverDuePrin1.AcNo " & _
                                     " where Basetype in (4,5) and (a.Status <> 9 and a.openingdate <= '" & GetDateStringForSQL(LDate, False) & "' or (a.closingdate > '" & _
                                    GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' and a.Status = 9)) and  " & _
-                                   "(select  NVL((select NVL(closingbalance,0) from balances where acno=a.Acno and a.branchcode=" & mbranchcode & " and " & _
+                                   "NVL((select NVL(closingbalance,0) from balances where acno=a.Acno and a.branchcode=" & mbranchcode & " and " & _
                                    "trndate='" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "'), NVL((Select * From (select  " & _
                                    "openingbalance from balances where acno=a.acno and a.openingdate <> trndate and a.branchcode=" & mbranchcode & " and " & _
                                    "trndate>'" & GetDateStringForSQL(DateAdd(DateInterval.Month, -1, LDate), False) & "' order by trndate)Where " & _
-                                   "RowNum<=1), (select openingbalance from accounts where acno=a.acno)))) as closingbalance < 0 " & _
+                                   "RowNum<=1), (select openingbalance from accounts where acno=a.acno))) < 0 " & _
                                    "and not ((NVL(LimitPrin.LimitPrincipal,0)-NVL(OSPrinc.OSPrinciple,0)) = 0 and NVL(DS.Disbursement,0) = 0 and NVL(Trn.TrnAmount,0)=0 and (NVL(OverDuePrin1.OverDueInterest1,0)-NVL(TrnPrin.RecInterest,0))=0 and (NVL(OverDuePrin.OverDuePrinciple,0)-NVL(TrnPrin.RecPrinciple,0))=0) "
                             ' RepType 1 sorts first on SecurityNature.RegDispCode, whatever the
                             ' FontType.
@@ -620,12 +620,12 @@ Partial Public Class clsReport4
                         ' to get the earliest later row. The branch test sits inside the lookups,
                         ' so for an account of another branch both Balances lookups return nothing
                         ' and only Accounts.OpeningBalance counts.
-                        strBal = "(select NVL((select NVL(closingbalance,0) from balances" & _
+                        strBal = "NVL((select NVL(closingbalance,0) from balances" & _
                                  " where acno=AC.Acno and ac.branchcode=" & mbranchcode & " and trndate='" & _
-                                 GetDateStringForSQL(LDate, False) & "') as closingbalance , NVL((Select * From(select openingbalance from balances" & _
+                                 GetDateStringForSQL(LDate, False) & "'), NVL((Select * From(select openingbalance from balances" & _
                                  " where acno=AC.acno and ac.branchcode=" & mbranchcode & " and trndate>'" & _
                                  GetDateStringForSQL(LDate, False) & "' order by trndate)Where RowNum<=1), (select openingbalance from accounts" & _
-                                 " where acno=ac.acno))))"
+                                 " where acno=ac.acno)))"
                     Else
                         ' "closingbalance = expr" is the SQL Server alias form, and top 1 with
                         ' order by trndate picks the earliest later row. The fallback order must
@@ -820,7 +820,7 @@ Partial Public Class clsReport4
                              " (Select acno,sum(" & GetIsNullForSQL() & "(principle,0)) as LimitPrincipal from loandetails group by acno) l " & _
                              " where(a.acno = l.acno And L.LimitPrincipal >= 5000000 And a.Customernumber = c.code) " & _
                              " and (a.status <> 9 and a.openingdate <= '" & GetDateStringForSQL(LDate, False) & "' or (a.closingdate > '" & GetDateStringForSQL(LDate, False) & "' and a.status = 9)) ) " & _
-                             " and (select closingbalance= " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(closingbalance,0) from balances where acno=a.Acno and branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(LDate, False) & "'), " & GetIsNullForSQL() & "((Select * From (select openingbalance from balances where acno=a.acno and branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(LDate, False) & "' order by trndate)Where RowNum<=1), (select openingbalance from accounts where acno=a.acno)))) < 0 order by a.name  "
+                             " and " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(closingbalance,0) from balances where acno=a.Acno and branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(LDate, False) & "'), " & GetIsNullForSQL() & "((Select * From (select openingbalance from balances where acno=a.acno and branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(LDate, False) & "' order by trndate)Where RowNum<=1), (select openingbalance from accounts where acno=a.acno))) < 0 order by a.name  "
                     Else
                         ' Principle is sanctioned principal less the larger of principal recovered
                         ' and instalment principal due by LDate. Example: 6000000 sanctioned with
@@ -883,7 +883,7 @@ Partial Public Class clsReport4
                         ' cnt: 1234567 with cnt 1000 gives 567, and with cnt 1 it is always 0.
                         strSQL = strBalField & "M.Acno, M.Name,LM.LimitPrinciple,LTRN.TrnPrinciple,(" & _
                         "" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0)-" & GetIsNullForSQL() & "(DS1.DisbursementNew,0))/" & cnt & " as LoanAmount," & _
-                            "(" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0))%" & cnt & " as LoanFranctionAmt,LD.LoanMaturityDate," & _
+                            "MOD(" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0)," & cnt & ") as LoanFranctionAmt,LD.LoanMaturityDate," & _
                             "(Case " & _
                             "when LoanMaturityDate > '" & GetDateStringForSQL(LDate, False) & "' then (" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0)-" & GetIsNullForSQL() & "(DS1.DisbursementNew,0)) Else 0 end)/" & cnt & " as NotOverDue," & _
                             "to_Date('" & GetDateStringForSQL(LDate, False) & "') - to_Date(LoanMaturityDate)," & _
@@ -900,10 +900,10 @@ Partial Public Class clsReport4
                             " left outer join (Select acno,sum(" & GetIsNullForSQL() & "(principle,0)) as LimitPrinciple from loandetails group by acno) LM on M.Acno = LM.AcNo " & _
                             " Left Outer Join (Select Acno, " & GetIsNullForSQL() & "(sum(ActualAmount),0) as DisbursementNew From DisbursementSchedule Where DisbDate >  '" & GetDateStringForSQL(LDate, False) & "'  group by Acno) DS1 on DS1.Acno = m.acno " & _
                             " left outer join (select AcNo," & GetIsNullForSQL() & "(sum(RecPrinciple),0) TrnPrinciple from TrnLoanDetails where " & GetIsNullForSQL() & "(status,0) <> 9 and trndate <= '" & GetDateStringForSQL(LDate, False) & "' group by AcNo) LTRN on M.AcNo = LTRN.AcNo, LoanDetails LD " & _
-                            " Where M.Acno = LD.Acno and M.Basetype = 5 and M.branchcode = " & mbranchcode & " And (" & GetIsNullForSQL() & "(M.Status,0) <> 9 and M.openingdate <= '" & GetDateStringForSQL(LDate, False) & "' or (" & GetIsNullForSQL() & "(M.Status,0) =9 and M.ClosingDate > '" & GetDateStringForSQL(LDate, False) & "')) and (" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0)) > 0  and (select  " & _
-                            GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(closingbalance,0) from balances where acno=LD.Acno and branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(LDate, False) & "') as closingbalance, " & GetIsNullForSQL() & "(Select * from (select " & _
+                            " Where M.Acno = LD.Acno and M.Basetype = 5 and M.branchcode = " & mbranchcode & " And (" & GetIsNullForSQL() & "(M.Status,0) <> 9 and M.openingdate <= '" & GetDateStringForSQL(LDate, False) & "' or (" & GetIsNullForSQL() & "(M.Status,0) =9 and M.ClosingDate > '" & GetDateStringForSQL(LDate, False) & "')) and (" & GetIsNullForSQL() & "(LM.LimitPrinciple,0)-" & GetIsNullForSQL() & "(LTRN.TrnPrinciple,0)) > 0  and " & _
+                            GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(closingbalance,0) from balances where acno=LD.Acno and branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(LDate, False) & "'), " & GetIsNullForSQL() & "((Select * from (select " & _
                             " openingbalance from balances where acno=LD.acno and branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(LDate, False) & "' order by trndate) Where RowNum<=1)," & _
-                            " (select openingbalance from accounts where acno=LD.acno)))) < 0 order by purpose.Code,M.Acno "
+                            " (select openingbalance from accounts where acno=LD.acno))) < 0 order by purpose.Code,M.Acno "
                     Else
                         ' Datediff(Day, LDate, LoanMaturityDate) is maturity minus LDate. Because
                         ' every bucket applies abs() together with maturity on or before LDate,
