@@ -87,8 +87,9 @@ Partial Public Class clsReport4
             End If
 
             ' The first half measures age from DueFrom to the report date, for loans maturing
-            ' after it. The second half measures age up to LoanMaturityDate instead. Both keep
-            ' only OverDue > 0 and the inclusive account range.
+            ' after it. The second half measures age up to LoanMaturityDate instead, for the
+            ' others (matured by then, or with no maturity date). Both keep only OverDue > 0 and
+            ' the inclusive account range.
             If DBType = DataBaseTypeEnum.Oracle Then
                 mTempQuery = "Select Acno, Name , LoanAmount/" & lngFactor & " as LoanAmount , Sector," & _
                     "(Case when DueFrom is Null then LoanAmount Else 0 end)/" & lngFactor & " as NotOverDue," & _
@@ -111,11 +112,11 @@ Partial Public Class clsReport4
                     "(Case when Vstl_MonthsBetween(DueFrom, LoanMaturityDate) <= " & Month1 & _
                     " and DueFrom is Not Null then OverDue Else 0 end)/" & lngFactor & " as OverDueUpTo3, " & _
                     " (Case when Vstl_MonthsBetween(DueFrom, LoanMaturityDate) > " & Month1 & _
-                    " and Vstl_MonthsBetween(Month,DueFrom, LoanMaturityDate) <= " & Month2 & _
+                    " and Vstl_MonthsBetween(DueFrom, LoanMaturityDate) <= " & Month2 & _
                     " and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo6, " & _
                     "(Case when Vstl_MonthsBetween(DueFrom, LoanMaturityDate) > " & _
-                    Month2 & " and Vstl_MonthsBetween(Month,DueFrom, LoanMaturityDate) <= " & Month3 & " and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo1, " & _
-                    "(Case when Vstl_MonthsBetween(DueFrom, LoanMaturityDate) >  " & Month3 & "  and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo12 from " & mTempTable & " where overdue > 0  and " & _
+                    Month2 & " and Vstl_MonthsBetween(DueFrom, LoanMaturityDate) <= " & Month3 & " and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo1, " & _
+                    "(Case when Vstl_MonthsBetween(DueFrom, LoanMaturityDate) >  " & Month3 & "  and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo12 from " & mTempTable & " where overdue > 0  and (LoanMaturityDate <= '" & GetDateStringForSQL(mgetDate, False) & "' or LoanMaturityDate is null) and " & _
                     "( Acno >= " & pStAcNo & " and Acno <= " & _
                      pEndAcNo & "  )order by Acno"
 
@@ -149,7 +150,7 @@ Partial Public Class clsReport4
                     " and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo6, " & _
                     "(Case when Datediff(Month,DueFrom, LoanMaturityDate) > " & _
                     Month2 & " and Datediff(Month,DueFrom, LoanMaturityDate) <= " & Month3 & " and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo1, " & _
-                    "(Case when Datediff(Month,DueFrom, LoanMaturityDate) >  " & Month3 & "  and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo12 from " & mTempTable & " where overdue > 0  and " & _
+                    "(Case when Datediff(Month,DueFrom, LoanMaturityDate) >  " & Month3 & "  and DueFrom is Not Null then OverDue Else 0 end) /" & lngFactor & " as OverDueUpTo12 from " & mTempTable & " where overdue > 0  and (LoanMaturityDate <= '" & GetDateStringForSQL(mgetDate, False) & "' or LoanMaturityDate is null) and " & _
                     "( Acno >= " & pStAcNo & " and Acno <= " & _
                      pEndAcNo & "  )order by Acno"
             End If
