@@ -190,7 +190,7 @@ Partial Public Class clsReport4
                 ' DebitAmount and 0 under CreditAmount. Any other crdr value leaves C/G/T null and
                 ' the amount in DebitAmount.
                 SQL = "SElect b.AlphaCode,a.AcNo,c.Name,a.Particulars,a.ChequeNumber, " & _
-                    "(Case when a.crdr = 1  then 'CASH' when a.crdr = 2  then 'CLG' when a.crdr = 3  then 'TRF' when a.crdr = 4  then 'CASH' when a.crdr = 5  then 'CLG' when a.crdr = 6  then 'TRF' end) as 'C/G/T' ," & _
+                    "(Case when a.crdr = 1  then 'CASH' when a.crdr = 2  then 'CLG' when a.crdr = 3  then 'TRF' when a.crdr = 4  then 'CASH' when a.crdr = 5  then 'CLG' when a.crdr = 6  then 'TRF' end) as " & If(DBType = EnumClass.DataBaseTypeEnum.Oracle, """C/G/T""", "'C/G/T'") & " ," & _
                     "(Case when a.crdr <=3 and " & GetIsNullForSQL() & "(a.status,0) = 0 and a.type< 26 then a.Amount Else 0 end) as CreditAmount," & _
                     "(Case when a.crdr > 3 and " & GetIsNullForSQL() & "(a.status,0) = 0 and a.type< 26 then a.Amount Else 0 end) as DebitAmount , " & _
                     "a.Auto from Dailytransactions a,accounttype b,Accounts c where a.AcNo=c.AcNo " & _
@@ -424,7 +424,7 @@ Partial Public Class clsReport4
                 GetControllingBranchData = Nothing
                 Exit Function
             Else
-                CType(objcallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Bankwise Listing Report As On Date  : "
+                CType(objcallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Controlling Branch Report"
                 CType(objcallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), TextObject).Text = gStrRepHeader
                 CType(objcallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & " / " & terminalid
 
