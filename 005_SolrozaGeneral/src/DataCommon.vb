@@ -537,7 +537,7 @@ Public Class DataCommon
             If IsNothing(dtTable) Then dtTable = New DataTable
             da = GetDataAdapter(strSQL)
             da.Fill(dtTable)
-            dtTable.TableName = TableName
+            If TableName <> "" OrElse dtTable.DataSet Is Nothing Then dtTable.TableName = TableName
             Return dtTable
         Catch ex As Exception
 
