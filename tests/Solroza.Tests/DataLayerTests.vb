@@ -99,4 +99,33 @@ Public Class DataLayerTests
         conn.Close()
     End Sub
 
+    <Fact>
+    Public Sub TheAlertProcedureTheDataLayerCreatesAnswersInItsOutputs()
+        Client.Run(AddressOf AlertKeyScenario)
+    End Sub
+
+    ' The mobile alert procedure, made in day-end mode and called by name as the client calls it, answers
+    ' in its output parameters: a wrong key comes back as reason 99, "Invalid Key".
+    Private Shared Sub AlertKeyScenario()
+        Dim db As New Db
+        Dim sErr As String = ""
+        InDayEndMode(Sub() Assert.True(db.CreateAlertMarkingStoredProc(sErr), sErr))
+        Dim conn As Common.DbConnection = Nothing
+        Dim tr As Common.DbTransaction = db.GetTransaction(conn)
+        Using cmd As New SqlClient.SqlCommand("vstlProc_MakeAlertEntryInPool", CType(conn, SqlClient.SqlConnection), CType(tr, SqlClient.SqlTransaction))
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("@pCheckSum", "WRONG KEY")
+            For Each sName As String In Split("@pAcno @pAmount @pCrDr @pTrnDate @pTerminalId @pUserID @pTrnActualTime @pBankName")
+                cmd.Parameters.AddWithValue(sName, DBNull.Value)
+            Next
+            cmd.Parameters.Add("@poutErrMsg", SqlDbType.VarChar, 1000).Direction = ParameterDirection.Output
+            cmd.Parameters.Add("@poutReasonInd", SqlDbType.TinyInt).Direction = ParameterDirection.Output
+            cmd.ExecuteNonQuery()
+            Assert.Equal("Invalid Key", cmd.Parameters("@poutErrMsg").Value)
+            Assert.Equal(99, CInt(cmd.Parameters("@poutReasonInd").Value))
+        End Using
+        tr.Rollback()
+        conn.Close()
+    End Sub
+
 End Class
