@@ -151,12 +151,12 @@ Exit_Function:
                 lstrCriCurr = " and UPPER(at.currencycode)='" & pCurrencyCode.ToUpper.Replace("'", "''") & "'"
             End If
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' Oracle needs real tables, so names get the time as hhmmss plus a number from 0
-                ' to 999, for example tmpAcView093015427. Any leftover table with the same name is
+                ' Oracle needs real tables, so names get the first 20 hex digits of a new GUID,
+                ' keeping them within 30 characters. Any leftover table with the same name is
                 ' dropped first.
                 Randomize()
-                gTodayTrnAcView = "tmpAcView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
-                gTodayTrnGLView = "tmpGLView" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
+                gTodayTrnAcView = "tmpAcView" & Guid.NewGuid().ToString("N").Substring(0, 20)
+                gTodayTrnGLView = "tmpGLView" & Guid.NewGuid().ToString("N").Substring(0, 20)
                 DropTableExist(gTodayTrnAcView, True)
                 DropTableExist(gTodayTrnGLView, True)
             Else
