@@ -655,10 +655,7 @@ Partial Public Class ClsReport2
 
                         ' Address lines are joined with CRLF. The pin is appended to the last line
                         ' only when it is non-zero.
-                        strADDRESS1 = strADDRESS1 & IIf(IsDBNull(Trim(dtActDetail.Rows(0)("resaddress3").ToString)), "", vbCrLf & Trim(dtActDetail.Rows(0)("resaddress3").ToString)) + IIf(IsDBNull(dtActDetail.Rows(0)("rescity").ToString), "", vbCrLf & dtActDetail.Rows(0)("rescity").ToString) + IIf(IsDBNull(dtActDetail.Rows(0)("respin").ToString) Or Val(dtActDetail.Rows(0)("respin").ToString) = 0, "", "PinCode -" & dtActDetail.Rows(0)("respin").ToString)
-                        ' Single quotes are doubled because the same text also feeds the Address
-                        ' formula field.
-                        strADDRESS1 = Replace(strADDRESS1, "'", "''")
+                        strADDRESS1 = strADDRESS1 & IIf(Trim(dtActDetail.Rows(0)("resaddress3").ToString) = "", "", vbCrLf & Trim(dtActDetail.Rows(0)("resaddress3").ToString)) + IIf(Trim(dtActDetail.Rows(0)("rescity").ToString) = "", "", vbCrLf & dtActDetail.Rows(0)("rescity").ToString) + IIf(IsDBNull(dtActDetail.Rows(0)("respin").ToString) Or Val(dtActDetail.Rows(0)("respin").ToString) = 0, "", "PinCode -" & dtActDetail.Rows(0)("respin").ToString)
                         CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("custid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = dtActDetail.Rows(0)("code")
                         Try
                             CType(m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Emailid"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = IIf(IsDBNull(dtActDetail.Rows(0)("EmailID")), "", dtActDetail.Rows(0)("EmailID"))
@@ -698,7 +695,7 @@ Partial Public Class ClsReport2
 
                         End Try
                         Try
-                            m_cr.m_Report.DataDefinition.FormulaFields("Address").Text = getlinebreak(strADDRESS1)
+                            m_cr.m_Report.DataDefinition.FormulaFields("Address").Text = getlinebreak(Replace(strADDRESS1, "'", "''"))
 
                         Catch ex As Exception
                         End Try
