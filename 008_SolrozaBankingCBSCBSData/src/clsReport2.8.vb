@@ -112,22 +112,22 @@ Partial Public Class ClsReport2
 
                         Dim mTrnTable As String
                         mTrnTable = ""
-                        ' This loop moves mstregdate forward itself, so any later use of
-                        ' mstregdate sees the month after the last one scanned, not the requested
-                        ' start.
-                        Do While mstregdate <= menregdate
+                        ' The loop steps a copy, so mstregdate keeps the requested start for
+                        ' the title.
+                        Dim mMonthDate As Date = mstregdate
+                        Do While mMonthDate <= menregdate
                             ' Monthly tables are named "Trn" plus the short month name plus the
                             ' year. A date in March gives "Trn", then "Mar" in an English culture,
                             ' then the four-digit year.
-                            mTrnTable = "Trn" & MonthName(Month(mstregdate), True) & Year(mstregdate)
+                            mTrnTable = "Trn" & MonthName(Month(mMonthDate), True) & Year(mMonthDate)
                             ' Months with no table are skipped, so a range reaching past the
                             ' stored history still runs.
                             If ExecuteScalar("select count(name) from sysobjects where name='" & mTrnTable & "' and xtype='U'", True) > 0 Then
-                                mcommand = mcommand & " union all " & mSelectionString & " from " & mTrnTable & mFROMSource
+                                mcommand = mcommand & IIf(String.IsNullOrEmpty(mcommand), "", " union all ") & mSelectionString & " from " & mTrnTable & mFROMSource
                             End If
                             ' The next month is entered on its 1st, so the month of menregdate
                             ' is read too.
-                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mstregdate.Year, mstregdate.Month, 1))
+                            mMonthDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mMonthDate.Year, mMonthDate.Month, 1))
                         Loop
 
                         mcommand = mcommand & mOrderBySource
@@ -191,12 +191,13 @@ Partial Public Class ClsReport2
 
                         Dim mTrnTable As String
                         mTrnTable = ""
-                        Do While mstregdate <= menregdate
-                            mTrnTable = "Trn" & MonthName(Month(mstregdate), True) & Year(mstregdate)
+                        Dim mMonthDate As Date = mstregdate
+                        Do While mMonthDate <= menregdate
+                            mTrnTable = "Trn" & MonthName(Month(mMonthDate), True) & Year(mMonthDate)
                             If ExecuteScalar("select count(name) from sysobjects where name='" & mTrnTable & "' and xtype='U'", True) > 0 Then
-                                mcommand = mcommand & " union all " & mSelectionString & " from " & mTrnTable & mFROMSource
+                                mcommand = mcommand & IIf(String.IsNullOrEmpty(mcommand), "", " union all ") & mSelectionString & " from " & mTrnTable & mFROMSource
                             End If
-                            mstregdate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mstregdate.Year, mstregdate.Month, 1))
+                            mMonthDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, 1, New Date(mMonthDate.Year, mMonthDate.Month, 1))
                         Loop
 
                         mcommand = mcommand & mOrderBySource
