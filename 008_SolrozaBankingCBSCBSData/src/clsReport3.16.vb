@@ -211,6 +211,8 @@ EventExitSub:
                     CType(oRptFile.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = pUserId & " / " & pTerminal
                 Catch ex As System.Exception
                 End Try
+            Else
+                Exit Function
             End If
             blnData = True
             GetTranAsciiRep = oRptFile.m_Report
