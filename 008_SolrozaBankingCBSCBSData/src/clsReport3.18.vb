@@ -112,7 +112,7 @@ Partial Public Class clsReport3
                     & "' and '" & GetDateStringForSQL(mClosingDate, False) & "'  " & strBr & " and  " _
                     & sqlNull & "(authorised,0) = 1 and " & sqlNull & "(status,0) = 0 and " _
                     & sqlNull & "(type,0) between 0 and 25 group by acno " _
-                    & "    union " _
+                    & "    union all " _
                     & "      select acno, sum(case when crdr < 4 then amount else 0 end) as credit1, " _
                     & "           sum(case when crdr> 3 then amount else 0 end) as debit1 " _
                     & "from dailytransactions  " _
@@ -163,14 +163,14 @@ Partial Public Class clsReport3
                     strSql = strSql & " MonthlyTransactions m "
 
                 End If
-                ' Unlike the period rows, this row always filters on the given branch code and
-                ' accepts types 0 to 27.
+                ' Like the period rows, this row filters on the branch code except for head office,
+                ' and accepts types 0 to 27.
                 strSql = strSql & "  where bsf.SubGroupCode = gm.SubGroupCode " _
                       & "and m.Acno = gm.GLAcNo " _
                       & "and bsf.CashFlow in (5) " _
                       & "and Bsf.GroupID = bm.code  " _
                     & "and m.TrnDate <= '" & GetDateStringForSQL(DateAdd(DateInterval.Day, -1, mClosingDate), False) _
-                    & "' and BranchCode = " & mbranchcode & " and  " _
+                    & "' " & strBr & " and  " _
                     & sqlNull & "(m.authorised,0) = 1 and " & sqlNull & "(m.status,0) = 0 and " _
                     & sqlNull & "(m.type,0) between 0 and 27  "
 
