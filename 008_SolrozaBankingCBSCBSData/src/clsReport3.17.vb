@@ -185,7 +185,7 @@ Partial Public Class clsReport3
                                          & "' and '" & GetDateStringForSQL(mClosingDate, False) & "' " _
                                          & " " & mFilter2 & " and  " _
                                         & GetIsNullForSQL() & "(authorised,0) = 1 and " & GetIsNullForSQL() & "(status,0) = 0 and " & GetIsNullForSQL() & "(type,0) between 0 and 25" _
-                                        & " group by acno  union  " _
+                                        & " group by acno  union all  " _
                                         & "select acno, sum(case when crdr < 4 then amount else 0 end) as credit1,  " _
                                         & "sum(case when crdr> 3 then amount else 0 end) as debit1 from dailytransactions  " _
                                         & "where TrnDate between '" & GetDateStringForSQL(mOpeningdate, False) & "' and '" _
@@ -232,7 +232,7 @@ Partial Public Class clsReport3
                                          & "' and '" & GetDateStringForSQL(mClosingDate, False) & "' " _
                                          & " " & mFilter2 & " and  " _
                                         & GetIsNullForSQL() & "(authorised,0) = 1 and " & GetIsNullForSQL() & "(status,0) = 0 and " & GetIsNullForSQL() & "(type,0) between 0 and 25" _
-                                        & " group by acno  union  " _
+                                        & " group by acno  union all  " _
                                         & "select acno, sum(case when crdr < 4 then amount else 0 end) as credit1,  " _
                                         & "sum(case when crdr> 3 then amount else 0 end) as debit1 from dailytransactions  " _
                                         & "where TrnDate between '" & GetDateStringForSQL(mOpeningdate, False) & "' and '" _
@@ -423,7 +423,7 @@ Partial Public Class clsReport3
                                         & "' and '" & GetDateStringForSQL(mClosingDate, False) & "' " _
                                         & " " & mFilter2 & " and  " _
                                        & GetIsNullForSQL() & "(authorised,0) = 1 and " & GetIsNullForSQL() & "(status,0) = 0 and " & GetIsNullForSQL() & "(type,0) between 0 and 25" _
-                                        & " group by acno  union  " _
+                                        & " group by acno  union all  " _
                                         & "select acno, sum(case when crdr < 4 then amount else 0 end) as credit1,  " _
                                         & "sum(case when crdr> 3 then amount else 0 end) as debit1 from dailytransactions  " _
                                         & "where TrnDate between '" & GetDateStringForSQL(mOpeningdate, False) & "' and '" _
@@ -468,7 +468,7 @@ Partial Public Class clsReport3
                                         & "' and '" & GetDateStringForSQL(mClosingDate, False) & "' " _
                                         & " " & mFilter2 & " and  " _
                                        & GetIsNullForSQL() & "(authorised,0) = 1 and " & GetIsNullForSQL() & "(status,0) = 0 and " & GetIsNullForSQL() & "(type,0) between 0 and 25" _
-                                        & " group by acno  union  " _
+                                        & " group by acno  union all  " _
                                         & "select acno, sum(case when crdr < 4 then amount else 0 end) as credit1,  " _
                                         & "sum(case when crdr> 3 then amount else 0 end) as debit1 from dailytransactions  " _
                                         & "where TrnDate between '" & GetDateStringForSQL(mOpeningdate, False) & "' and '" _
