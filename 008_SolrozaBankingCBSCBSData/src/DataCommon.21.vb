@@ -202,8 +202,8 @@ Partial Public Class DataCommon
             strsb.AppendLine("          ")
             strsb.AppendLine("         IF @intRep = 3 ")
             strsb.AppendLine("         BEGIN ")
-            ' This report has no branch filter. iNPAReason is joined only by its two flags, so
-            ' each account row repeats once for every reason that has both flags set.
+            ' iNPAReason is joined only by its two flags, so each account row repeats once for
+            ' every reason that has both flags set. Branch 9999 means all branches.
             strsb.AppendLine("            SET @strSQL = 'select a.acno ,a.name ,  c.EmailID ,a.Ledger , am.ClearBalance ,c.GroupNo , a.OpeningDate , am.LastOperationDate, am.NPACode , am.NPADate ,np.Classification ,  ")
             strsb.AppendLine("            c.CellPhone,ac.FreezingInd ,nr.Description , nr.LoanApply ,nr.AdvApply , c.ResAddress1 , c.ResAddress2 , c.ResAddress3 ,C.ResPin ,  c.ResPhone1,c.ResPhone2 ,  ")
             strsb.AppendLine("            c.OfficeAddress1,c.OfficeAddress2,c.OfficeAddress3 ,c.OffPin , c.OffPhone1 ,c.offPhone2 , c.Constitution  , a.Status ,  c.Category , ac.SSI , c.Caste ,  ")
@@ -217,6 +217,7 @@ Partial Public Class DataCommon
             strsb.AppendLine("            Where a.acno = am.acno And a.acno = ac.acno And a.acno = la.acno And a.acno = ld.acno and am.acno = ac.acno and am.acno =  la.acno  and am.acno = ld.acno  ")
             strsb.AppendLine("            and ac.acno = la.acno and ac.acno = ld.acno and  la.acno = ld.acno and a.CustomerNumber  = c.Code and nr.LoanApply  = 1 and nr.AdvApply = 1  ")
             strsb.AppendLine("            and s.Code = la.SecurityCode and am.NPACode = np.Code  and a.acno between ' + CAST(@stAcno AS VARCHAR) + ' and ' + CAST(@EndAcno AS VARCHAR) ")
+            strsb.AppendLine("            IF @mBranchCode <> 9999 SET @strSQL = @strSQL + ' and a.BranchCode = ' + CAST(@mBranchCode AS VARCHAR) ")
             strsb.AppendLine("         END -- IF @intRep = 3 ")
             strsb.AppendLine("          ")
             strsb.AppendLine("         IF @intRep = 4 ")
