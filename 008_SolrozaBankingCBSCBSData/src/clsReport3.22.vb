@@ -254,31 +254,31 @@ Partial Public Class clsReport3
                 sbSql.Append(" case ab.OutClgAmt when 0 then 100 else (ab.OutRetClgAmt * 100.0) / ab.OutClgAmt end as OutPer ")
                 sbSql.Append(" from (select d.BranchCode,d.TrnDate, ")
                 ' Each figure is a correlated subquery on the same branch and day as the outer
-                ' row. The outer ISNULL turns an empty subquery into 0, so the case above sees 0
+                ' row. The outer null check turns an empty subquery into 0, so the case above sees 0
                 ' and not null.
-                sbSql.Append(" isnull((select isnull(sum(d1.amount),0) as InwClgAmt from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(sum(d1.amount),0) as InwClgAmt from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
                 ' Only rows with Auto > 0, Status 0, Authorised 1 and type 2 count. CrDr 5 is
                 ' summed as inward clearing, and CrDr 2 further down as outward.
                 sbSql.Append(" and d1.BranchCode=d.BranchCode and d1.Auto>0 And d1.Status=0 and d1.Authorised=1 and d1.type=2 and d1.CrDr=5),0) as InwClgAmt, ")
-                sbSql.Append(" isnull((select isnull(count(d1.auto),0) as InwClgChq from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(count(d1.auto),0) as InwClgChq from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
                 sbSql.Append(" and d1.BranchCode=d.BranchCode and d1.Auto>0 And d1.Status=0 and d1.Authorised=1  ")
                 sbSql.Append(" and d1.type=2 and d1.CrDr=5),0) as InwClgChqs, ")
                 ' Inward and outward returns come from their own tables, skipping rows whose
                 ' status is 9.
-                sbSql.Append(" isnull((select isnull(sum(i.amount),0) as InwRetClgAmt from InwardReturn i where i.TrnDate = d.TrnDate  ")
-                sbSql.Append(" And ISNULL(i.status,0)<>9 and i.BranchCode=d.BranchCode),0) as InwRetClgAmt, ")
-                sbSql.Append(" isnull((select isnull(count(i.Auto),0) as InwRetClgChqs from InwardReturn i where i.TrnDate = d.TrnDate  ")
-                sbSql.Append(" And ISNULL(i.status,0)<>9 and i.BranchCode=d.BranchCode),0) as InwRetClgChq, ")
-                sbSql.Append(" isnull((select isnull(sum(d1.amount),0) as OutClgAmt from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(sum(i.amount),0) as InwRetClgAmt from InwardReturn i where i.TrnDate = d.TrnDate  ")
+                sbSql.Append(" And " & GetIsNullForSQL() & "(i.status,0)<>9 and i.BranchCode=d.BranchCode),0) as InwRetClgAmt, ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(count(i.Auto),0) as InwRetClgChqs from InwardReturn i where i.TrnDate = d.TrnDate  ")
+                sbSql.Append(" And " & GetIsNullForSQL() & "(i.status,0)<>9 and i.BranchCode=d.BranchCode),0) as InwRetClgChq, ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(sum(d1.amount),0) as OutClgAmt from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
                 sbSql.Append(" and d1.BranchCode=d.BranchCode and d1.Auto>0 And d1.Status=0 and d1.Authorised=1  ")
                 sbSql.Append(" and d1.type=2 and d1.CrDr=2),0) as OutClgAmt, ")
-                sbSql.Append(" isnull((select isnull(count(d1.auto),0) as OutClgChqs from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(count(d1.auto),0) as OutClgChqs from " & str_Dtr & " d1 where d1.TrnDate=d.TrnDate  ")
                 sbSql.Append(" and d1.BranchCode=d.BranchCode and d1.Auto>0 And d1.Status=0 and d1.Authorised=1  ")
                 sbSql.Append(" and d1.type=2 and d1.CrDr=2),0) as OutClgChqs, ")
-                sbSql.Append(" isnull((select isnull(sum(O.Amount),0) as OutRetClgAmt from OutwardReturn O where O.TrnDate = d.TrnDate  ")
-                sbSql.Append(" And ISNULL(O.Status,0)<>9 and O.BranchCode=d.BranchCode),0) as OutRetClgAmt, ")
-                sbSql.Append(" isnull((select isnull(count(O.Auto),0) as OutRetClgChqs from OutwardReturn O where O.TrnDate = d.TrnDate  ")
-                sbSql.Append(" And ISNULL(O.Status,0)<>9 and O.BranchCode=d.BranchCode),0) as OutRetClgChqs ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(sum(O.Amount),0) as OutRetClgAmt from OutwardReturn O where O.TrnDate = d.TrnDate  ")
+                sbSql.Append(" And " & GetIsNullForSQL() & "(O.Status,0)<>9 and O.BranchCode=d.BranchCode),0) as OutRetClgAmt, ")
+                sbSql.Append(" " & GetIsNullForSQL() & "((select " & GetIsNullForSQL() & "(count(O.Auto),0) as OutRetClgChqs from OutwardReturn O where O.TrnDate = d.TrnDate  ")
+                sbSql.Append(" And " & GetIsNullForSQL() & "(O.Status,0)<>9 and O.BranchCode=d.BranchCode),0) as OutRetClgChqs ")
                 sbSql.Append(" from " & str_Dtr & " d where d.TrnDate between '" & GetDateStringForSQL(mOpeningdate, False) & "' and '" & GetDateStringForSQL(mClosingDate, False) & "' ")
                 sbSql.Append(branCon)
                 ' The result has one row per branch per day that has at least one row in the
@@ -432,6 +432,10 @@ Partial Public Class clsReport3
                     Exit Function
                 End If
 
+            Else
+                blndata = False
+                GetReferencePersonData = Nothing
+                Exit Function
             End If
             blndata = True
             GetReferencePersonData = CrReport.m_Report
