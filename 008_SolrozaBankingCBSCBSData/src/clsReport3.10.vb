@@ -303,7 +303,7 @@ Partial Public Class clsReport3
                             Next
                             ''''' OpeningBal +newamt,clsamt,clsbal,closing balance
                             MAtamt = (IIf(IsDBNull(ovtot) = True, 0, ovtot) + IIf(IsDBNull(ovnew) = True, 0, ovnew)) - IIf(IsDBNull(ovclos) = True, 0, ovclos)
-                            retVal = StringToRs(dtShow, "        Amount        " & setStrVal(ovtot, 15, 2) & setStrVal(ovnew, 16, 2) & setStrVal(ovclos, 16, 2))
+                            retVal = StringToRs(dtShow, "        Amount        " & setStrVal(ovtot, 15, 2) & setStrVal(ovnew, 16, 2) & setStrVal(ovclos, 16, 2) & setStrVal(MAtamt, 16, 2))
 
                         End If
                     End With
