@@ -122,6 +122,9 @@ Partial Public Class clsReport4
 
                     End If
                 End If
+            Else
+                blnData = False
+                Return Nothing
             End If
 
             AddToLog("GetGEBCollection", strsql)
@@ -130,6 +133,8 @@ Partial Public Class clsReport4
             ' with blnData False.
             If GEBDT.Rows.Count = 0 Then
                 blnData = False
+                objCallReport.m_Report.Close()
+                objCallReport.m_Report.Dispose()
                 Return Nothing
             Else
                 objCallReport.m_Report.Database.Tables(0).SetDataSource(GEBDT)
@@ -325,11 +330,16 @@ Partial Public Class clsReport4
                     strSql = strSql & " and  TrnPoint.CrLineNo in (" & BuildInListLiterals(Creditline) & ")"
                 End If
 
+            Else
+                blnData = False
+                Return Nothing
             End If
             AddToLog("GetTrnPoints", strSql)
             dtTrnPointDetails = OpenDataTable(strSql, "", True)
             If dtTrnPointDetails.Rows.Count = 0 Then
                 blnData = False
+                objCallReport.m_Report.Close()
+                objCallReport.m_Report.Dispose()
                 Return Nothing
             Else
                 objCallReport.m_Report.Database.Tables(0).SetDataSource(dtTrnPointDetails)
