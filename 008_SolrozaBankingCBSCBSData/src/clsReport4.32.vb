@@ -343,7 +343,7 @@ Partial Public Class clsReport4
             ' leaves out accounts that have no row there. PANLimit is the Type 1 PANForCashAmount
             ' for the GL code, or 0 when that value is null. The subquery must find at most one
             ' Type 1 row per account code.
-            Dim strSql As String = "Select A.Acno,A.Name, Case When G.AccountNature=5 Then" _
+            Dim strSql As String = "Select Distinct A.Acno,A.Name, Case When G.AccountNature=5 Then" _
             & "(Select " & GetIsNullForSQL() & "(PANForCashAmount,0)" _
             & " From RemitParameters Where AccountCode=G.Acno And Type=1) Else 0 End as PANLimit" _
             & ",A.CurrencyCode" _
