@@ -165,16 +165,16 @@ Partial Public Class dAccounts
     End Function
     ''' <summary>
     ''' The inner join to RemitParameters without a Type filter drops accounts that have no
-    ''' remittance parameters. It also repeats an account once per parameter row it has. PANLimit is
+    ''' remittance parameters. Distinct lists each account once, whatever its parameter rows. PANLimit is
     ''' the sold-amount cash limit for GLPayable and 0 for other natures.
     ''' </summary>
     Public Function GetListByGLAcNatureWithRemmitance(ByVal pAcNature As GLPLAccountNatureEnum) As DataTable
         Dim strGLPLQuery As String = ""
         Try
             If (DBType = DataBaseTypeEnum.ORACLE) Then
-                strGLPLQuery = "Select A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
+                strGLPLQuery = "Select Distinct A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
             ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
-                strGLPLQuery = "Select A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
+                strGLPLQuery = "Select Distinct A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno  Order By A.Acno"
             End If
             Return OpenDataTable(strGLPLQuery, TableName)
         Catch ex As Exception
@@ -187,9 +187,9 @@ Partial Public Class dAccounts
             If (DBType = DataBaseTypeEnum.ORACLE) Then
                 ' This excludes by ConstituentBank.glacno, not by AcNo as in
                 ' GetListByGLPLAcNature.
-                strGLPLQuery = "Select A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank) Order By A.Acno"
+                strGLPLQuery = "Select Distinct A.Acno,A.Name, decode(G.AccountNature," & GLPLAccountNatureEnum.GLPayable & ",(Select Nvl(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & "), 0) as PANLimit,A.CurrencyCode " & " From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And NVL(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank) Order By A.Acno"
             ElseIf (DBType = DataBaseTypeEnum.SQLSERVER) Then
-                strGLPLQuery = "Select A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank)  Order By A.Acno"
+                strGLPLQuery = "Select Distinct A.Acno,A.Name,PANLimit=Case When G.AccountNature=" & GLPLAccountNatureEnum.GLPayable & " Then(Select IsNull(PANForCashAmount,0) From RemitParameters Where AccountCode=G.Acno And Type=" & RemittanceParam.SoldAmount & ") Else 0 End,A.CurrencyCode From Accounts A,GLPL G,RemitParameters r Where G.AccountNature=" & pAcNature & " And A.Acno=G.Acno And A.Authorised=0 And IsNull(A.Status,0)<>9 And A.ProcessOver=1 and r.AccountCode =g.Acno and g.acno not in(select glacno from ConstituentBank)  Order By A.Acno"
             End If
             Return OpenDataTable(strGLPLQuery, TableName)
         Catch ex As Exception
