@@ -195,6 +195,8 @@ Partial Public Class clsReport4
             If dt.Rows.Count = 0 Then
                 blnData = False
 
+                objReport.m_Report.Close()
+                objReport.m_Report.Dispose()
                 GetBackDatedEntryList = Nothing
 
                 Exit Function
@@ -273,14 +275,14 @@ Partial Public Class clsReport4
                 Else
 
                     ' Same balance fallback as the Oracle branch, but the later row is taken with
-                    ' top 1 from any date after ToDate, without matching the branch.
+                    ' top 1 ordered by date after ToDate, without matching the branch.
                     strSQLsummary = "" & _
     " SELECT DISC.Acno, DISC.DisbNo, DISC.DisbDate, DISC.DisbAmount, DISC.ActualDate, DISC.ActualAmount," & _
             " DISC.Operator, DISC.Supervisor, DISC.Authorised, " & _
             " DISC.BranchCode, DISC.UsedAmount, AC.Name, U.AlphaCode AS OPR, U1.AlphaCode AS SPR, la.SecurityCode, SecurityNature.Descr AS SecNature, " & _
              GetIsNullForSQL() & " ((select closingbalance from balances where " & _
              " trndate ='" & GetDateStringForSQL(ToDate, False) & "' and acno = disc.acno), " & GetIsNullForSQL() & " ((select top 1 openingbalance from balances where" & _
-            " trndate >'" & GetDateStringForSQL(ToDate, False) & "' and acno =disc.acno),ac.openingbalance)) as balance,"
+            " trndate >'" & GetDateStringForSQL(ToDate, False) & "' and acno =disc.acno order by trndate),ac.openingbalance)) as balance,"
 
                 End If
 
@@ -322,6 +324,8 @@ Partial Public Class clsReport4
             If dt.Rows.Count = 0 Then
                 blnData = False
 
+                objReport.m_Report.Close()
+                objReport.m_Report.Dispose()
                 GetLoandisbursementReport = Nothing
 
                 Exit Function
