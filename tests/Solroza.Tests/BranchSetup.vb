@@ -16,13 +16,13 @@ Friend Module BranchSetup
         FirstEntryByTransfer()
     End Sub
 
-    ' An authorised customer of the branch (with its e-mail, income tax code and customer type where given).
+    ' An authorised customer of the branch (with its e-mail, income tax code, customer type and member type where given).
     Public Function NewCustomer(ByVal br As Integer, ByVal name As String, Optional ByVal title As String = "MR", Optional ByVal email As String = Nothing,
-                                Optional ByVal itCode As Short = 0, Optional ByVal customerType As Short = 0) As Integer
+                                Optional ByVal itCode As Short = 0, Optional ByVal customerType As Short = 0, Optional ByVal memberType As String = Nothing) As Integer
         Dim no As Integer = New dCustomer().GetNextCustomerNo()
         Dim cust As New bCustomer With {.Code = no, .CustomerBaseType = EnumClass.CustomerTypesEnum.Individual, .CustomerType = customerType,
             .BranchCode = br, .TITLE = title, .Name = name, .OpenDate = WorkingDate, .OperatorID = 1, .Authorised = 1, .ITCode = itCode,
-            .EmailID = email, .EmailAllowed = If(String.IsNullOrEmpty(email), 0S, 1S)}
+            .EmailID = email, .EmailAllowed = If(String.IsNullOrEmpty(email), 0S, 1S), .Membertype = memberType}
         Assert.True(cust.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(cust.Pass(no, EnumClass.AuthoIDEnum.CustomerAccountPass, 2, 3, WorkingDate))
         Return no
