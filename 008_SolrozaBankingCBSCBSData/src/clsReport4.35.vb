@@ -242,7 +242,7 @@ Partial Public Class clsReport4
         Try
             If objReport.GetReport(9174, RptFileTypeEnum.Report, True) = True Then
                 ' Slabsummary goes out as a constant column so the report can read it on every
-                ' row. Status 9 accounts stay in only when closed before ToDate, and a null status
+                ' row. Status 9 accounts stay in only when closed after ToDate, and a null status
                 ' counts as 0. The between on SecurityNature.code drops rows with no security
                 ' nature despite the outer joins. Currency "ALL" removes the currency filter.
                 strSQL = "  SELECT " & Slabsummary & " as slabsumm,DISC.Acno, DISC.DisbNo, DISC.DisbDate, DISC.DisbAmount, DISC.ActualDate, DISC.ActualAmount, DISC.Operator, DISC.Supervisor, DISC.Authorised, " & _
@@ -256,7 +256,7 @@ Partial Public Class clsReport4
                       "  where DISC.status = 0 And DISC.authorised = 1 and DISC.Acno between " & FromACNo & " and " & ToACNo & IIf(Currencycode.ToUpper = "ALL", "", " And UPPER(AC.currencycode)='" & Currencycode.ToUpper.Replace("'", "''") & "'") & _
              " and DISC.ActualDate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "' " & _
              " and DISC.BranchCode=" & mbranchcode & "  and SecurityNature.code between " & FSecNature & " and " & TsecNature & " " & _
-              " and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate < '" & GetDateStringForSQL(ToDate, False) & "')) "
+              " and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate > '" & GetDateStringForSQL(ToDate, False) & "')) "
 
                 If DBType = DataBaseTypeEnum.Oracle Then
 
@@ -308,7 +308,7 @@ Partial Public Class clsReport4
                      " WHERE     (DISC.Status = 0) AND (DISC.Authorised = 1)" & _
              " AND (DISC.Acno BETWEEN " & FromACNo & " and " & ToACNo & ")" & IIf(Currencycode.ToUpper = "ALL", "", " And (UPPER(AC.currencycode)='" & Currencycode.ToUpper.Replace("'", "''") & "')") & " AND (DISC.ActualDate BETWEEN '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "')" & " AND (la.Status <> 9) AND (DISC.BranchCode = " & mbranchcode & ") AND " & _
              " (SecurityNature.Code BETWEEN " & FSecNature & " and " & TsecNature & ")" & _
-            " and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate < '" & GetDateStringForSQL(ToDate, False) & "')) "
+            " and (" & GetIsNullForSQL() & "(ac.status,0) <> 9 or (" & GetIsNullForSQL() & "(ac.status,0) = 9 and ac.closingdate > '" & GetDateStringForSQL(ToDate, False) & "')) "
 
 
                 Dim myField2 As TextObject
@@ -340,42 +340,42 @@ Partial Public Class clsReport4
             ' g holds the largest slab amount seen so far, starting from 0.
             Dim g As Double = 0
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p1").Text = Amt1
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p1").Text = Amt1.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt1 Then
                 g = Amt1
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p2").Text = Amt2
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p2").Text = Amt2.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt2 Then
                 g = Amt2
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p3").Text = Amt3
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p3").Text = Amt3.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt3 Then
                 g = Amt3
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p4").Text = Amt4
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p4").Text = Amt4.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt4 Then
                 g = Amt4
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p5").Text = Amt5
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p5").Text = Amt5.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt5 Then
                 g = Amt5
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p6").Text = Amt6
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p6").Text = Amt6.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt6 Then
                 g = Amt6
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p7").Text = Amt7
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p7").Text = Amt7.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt7 Then
                 g = Amt7
             End If
 
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p8").Text = Amt8
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p8").Text = Amt8.ToString(Globalization.CultureInfo.InvariantCulture)
             If g < Amt8 Then
                 g = Amt8
             End If
@@ -383,7 +383,7 @@ Partial Public Class clsReport4
             ' p9 gets the largest of zero and Amt1 through Amt9, not Amt9 itself. With Amt1 to
             ' Amt8 = 10, 20, ..., 80 and Amt9 = 50, p9 is 80, while p1 to p8 keep their own
             ' values.
-            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p9").Text = IIf(g < Amt9, Amt9, g)
+            objReport.m_Report.OpenSubreport("LoanDisbursementSummaryA4").DataDefinition.FormulaFields("p9").Text = CDbl(IIf(g < Amt9, Amt9, g)).ToString(Globalization.CultureInfo.InvariantCulture)
 
 
             Dim txtHead As TextObject = objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13")
