@@ -259,6 +259,9 @@ Partial Public Class clsReport4
 
                 CType(c.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text21"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Last Inspection Register " & FromACNo & " To " & ToACNo & " From Date " & FromDate.ToString("dd/MM/yyyy") & " To " & ToDate.ToString("dd/MM/yyyy") & " As on " & mworkingdate
 
+            Else
+                blnData = False
+                Return Nothing
             End If
 
             AddToLog("GetLastInspectionReg", strsql)
