@@ -252,9 +252,10 @@ CREATE TABLE StatementByEmail (
   PRIMARY KEY (Auto)
 )
 GO
--- Statements printed for an account or customer (bStatementPrintLog), numbered by Auto.
+-- Statements printed for an account or customer (bStatementPrintLog); on SQL Server the server numbers
+-- Auto (dStatementPrintLog reads it back with SCOPE_IDENTITY).
 CREATE TABLE StatementPrintLog (
-  Auto int NOT NULL,
+  Auto int IDENTITY(1,1) NOT NULL,
   CustNo int,
   Acno numeric(18,0),
   DepositNo smallint,
