@@ -100,7 +100,7 @@ Public Class dRunningNumbers
 
             Return "DRCASHSCROLL"
 
-         Case EnumClass.RunningNumbersEnum.ChangeHistoryBatchID
+         Case EnumClass.RunningNumbersEnum.ChangeHistoryBatchID, EnumClass.RunningNumbersEnum.BatchID
 
             Return "CORRECTIONBATCH"
 
