@@ -358,7 +358,7 @@ AtEnd:
                                 " trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' and acno = m.acno and status = 0 and type < 26) as receipt, " & _
                                 "  (select sum(amount) from monthlytransactions where crdr >= 4 and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' " & _
                                 " and acno = m.acno and status = 0 and type < 26) as payment from monthlytransactions m where acno = " & (rowType.Item("Acno")) & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' and status = 0 And Type < 26 group by acno"
-                dtFyTrn = Me.OpenDataTable(strQuery, dtFyTrn, "", True)
+                dtFyTrn = Me.OpenDataTable(strQuery, New DataTable, "", True)
                 ' When the account has no matching transactions in the period, no row comes
                 ' back. SanctionLimit, Debit and Credit then stay empty for that account.
                 If dtFyTrn.Rows.Count > 0 Then
