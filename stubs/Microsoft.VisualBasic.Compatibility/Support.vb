@@ -17,8 +17,13 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Return Global.System.IO.Path.GetFileNameWithoutExtension(oAsm.Location)
         End Function
 
-        ''' <summary>Formats the value with a VB format pattern.</summary>
+        ''' <summary>
+        ''' Formats the value with a VB6 format pattern; a null (Nothing or DBNull) gives "". For a date,
+        ''' VB6 reads Y, D and S in either case ("YYYY", "DD/MMM/YYYY") and MM after the hour as minutes.
+        ''' </summary>
         Public Function Format(ByVal pExpression As Object, Optional ByVal pStyle As String = "") As String
+            If pExpression Is Nothing OrElse TypeOf pExpression Is Global.System.DBNull Then Return ""
+            If TypeOf pExpression Is Date Then pStyle = Global.System.Text.RegularExpressions.Regex.Replace(pStyle.Replace("Y", "y").Replace("D", "d").Replace("S", "s"), "(?<=[Hh]:?)MM", "mm")
             Return Global.Microsoft.VisualBasic.Strings.Format(pExpression, pStyle)
         End Function
 
