@@ -329,7 +329,7 @@ AtEnd:
                             " a.openingdate,a.status,t.basetype,t.alphacode" & _
                             " from accounts a,accounttype t " & _
                             " where a.actype = t.code and a.actype in (" & SafeCodeList(mAcType) & ") and a.status <> 9 " & _
-                            " and openingdate <= '" & GetDateStringForSQL(mFromDate, False) & "'"
+                            " and openingdate <= '" & GetDateStringForSQL(mDate, False) & "'"
             m_Dt = Me.OpenDataTable(strQuery, m_Dt, "", True)
 
             Dim dtFyTrn As New DataTable
@@ -358,7 +358,7 @@ AtEnd:
                                 " trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' and acno = m.acno and status = 0 and type < 26) as receipt, " & _
                                 "  (select sum(amount) from monthlytransactions where crdr >= 4 and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' " & _
                                 " and acno = m.acno and status = 0 and type < 26) as payment from monthlytransactions m where acno = " & (rowType.Item("Acno")) & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mDate, False) & "' and status = 0 And Type < 26 group by acno"
-                dtFyTrn = Me.OpenDataTable(strQuery, dtFyTrn, "", True)
+                dtFyTrn = Me.OpenDataTable(strQuery, New DataTable, "", True)
                 ' When the account has no matching transactions in the period, no row comes
                 ' back. SanctionLimit, Debit and Credit then stay empty for that account.
                 If dtFyTrn.Rows.Count > 0 Then
@@ -366,12 +366,12 @@ AtEnd:
                     ' only when it is above zero and store 0 otherwise.
                     rowType.Item("SanctionLimit") = dtFyTrn.Rows(0).Item("Payment")
 
-                    If dtFyTrn.Rows(0).Item("Payment") > 0 Then
+                    If Not IsDBNull(dtFyTrn.Rows(0).Item("Payment")) AndAlso dtFyTrn.Rows(0).Item("Payment") > 0 Then
                         rowType.Item("Debit") = dtFyTrn.Rows(0).Item("Payment")
                     Else
                         rowType.Item("Debit") = 0
                     End If
-                    If dtFyTrn.Rows(0).Item("Receipt") > 0 Then
+                    If Not IsDBNull(dtFyTrn.Rows(0).Item("Receipt")) AndAlso dtFyTrn.Rows(0).Item("Receipt") > 0 Then
                         rowType.Item("Credit") = dtFyTrn.Rows(0).Item("Receipt")
                     Else
                         rowType.Item("Credit") = 0
