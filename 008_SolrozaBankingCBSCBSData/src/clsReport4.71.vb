@@ -221,7 +221,6 @@ Partial Public Class clsReport4
     Public Function GetUSerHistoryView(ByVal FromDate As Date, ByVal ToDate As Date, ByVal Fromuser As Integer, ByVal ToUser As Integer) As DataTable
         Dim dt As New DataTable
         ' The range sent to SQL starts on FromDate and ends before the day after ToDate.
-        Dim SearchDate As Date = FromDate
         Dim TDate As Date = DateAdd(DateInterval.Day, 1, ToDate)
         Dim sql As String
         Try
@@ -230,7 +229,7 @@ Partial Public Class clsReport4
             "UDH.NodeAddress as TerminalIP   FROM         BranchMaster BM INNER JOIN  Users ON BM.Code = " & _
             "Users.BranchCode RIGHT OUTER JOIN  UsersDisableHistory UDH ON Users.AlphaCode = UDH.AlphaCode  " & _
             "where " & _
-            " UDH.EntryDate >= '" & GetDateStringForSQL(SearchDate, False) & "' and UDH.EntryDate < '" & _
+            " UDH.EntryDate >= '" & GetDateStringForSQL(FromDate, False) & "' and UDH.EntryDate < '" & _
             GetDateStringForSQL(TDate, False) & "' and Users.code between " & Fromuser & " and " & ToUser & "  "
 
             dt = OpenDataTable(sql, "", True)
@@ -248,12 +247,10 @@ Partial Public Class clsReport4
     ''' </summary>
     Public Function GetUserDisabledView(ByVal FromDate As Date, ByVal ToDate As Date) As DataTable
         Dim dt As New DataTable
-        Dim SearchDate As Date
         Dim TDate As Date
         Try
             ' If either date is null, no date filter is applied and all disabled users are listed.
             If IsDateNull(FromDate) = False AndAlso IsDateNull(ToDate) = False Then
-                SearchDate = FromDate
                 TDate = DateAdd(DateInterval.Day, 1, ToDate)
             End If
             Dim sql As String
@@ -267,7 +264,7 @@ Partial Public Class clsReport4
             "UsersDisableHistory UDH ON Users.AlphaCode = UDH.AlphaCode" & _
             " and UDH.autono=(select Max(UDH2.AutoNo) from UsersDisableHistory UDH2 where UDH.alphacode=UDH2.alphacode)  "
             If IsDateNull(FromDate) = False AndAlso IsDateNull(ToDate) = False Then
-                sql &= " and UDH.EntryDate >= '" & GetDateStringForSQL(SearchDate, False) & "' and UDH.EntryDate < '" & _
+                sql &= " and UDH.EntryDate >= '" & GetDateStringForSQL(FromDate, False) & "' and UDH.EntryDate < '" & _
                 GetDateStringForSQL(TDate, False) & "' "
             End If
             ' Users with indicator 9 are excluded. The result is newest disable entry first.
