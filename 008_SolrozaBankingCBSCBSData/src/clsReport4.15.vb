@@ -228,12 +228,14 @@ Partial Public Class clsReport4
                 ' CrDr below 4 counts as collection and above 4 as payment, so CrDr 4 falls in
                 ' neither column. Each scalar subquery must return at most one row per account, or
                 ' the database rejects the whole query.
+                ' The four sums over MonthlyTransactions share this TrnDate range.
+                Dim sTrnDateRange As String = " and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' "
                 sSql = " select distinct am.acno,a.name, " _
-                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ) as CollTotAmt , " _
-                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ) as PayDuringPer , " _
+                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno" & sTrnDateRange & ") as CollTotAmt , " _
+                     & " (select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno= a.acno and ac.acno = p.acno and ac.acno = am.acno and a.acno = b.acno" & sTrnDateRange & ") as PayDuringPer , " _
                      & " (b.OpeningBalance +" _
-                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ),0) - " _
-                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno and ac.TrnDate between '" & GetDateStringForSQL(CDate(pstDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnDate), False) & "' ),0) ) as Balance " _
+                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr< 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno" & sTrnDateRange & "),0) - " _
+                     & " " & GetIsNullForSQL() & "((select sum(Amount) from MonthlyTransactions ac where CrDr > 4 and Status = 0 and Authorised = 1 and ac.acno = a.acno" & sTrnDateRange & "),0) ) as Balance " _
                      & " from AccountType at, Accounts a LEFT OUTER JOIN MonthlyTransactions m ON a.acno = m.acno   " _
                      & " LEFT OUTER JOIN PPFMaster p ON a.acno = p.acno " _
                      & " LEFT OUTER JOIN AccountMaster am ON a.acno = am.acno " _
