@@ -47,7 +47,7 @@ Partial Public Class ClsReport2
                         " ,  c.AccountName from DepositMaster a,accounts b, accounttype c  Where a.Acno = b.Acno And " & _
                           " a.scheme = c.Code  and b.currencycode = c.currencycode And " & GetIsNullForSQL() & "(b.Status,0) <> 9 And " & _
                         " " & GetIsNullForSQL() & "(a.status,0) <>9  and  a.acno between " & dblStAcno & "  and " & dblEnAcNo & _
-                          "   " & " and  " & IIf(VB.Trim(arrColumnNo(intColumnNo)) = "", "", arrColumnNo(intColumnNo) & "  and  ") & " " & _
+                          "   " & " and  " & arrColumnNo(intColumnNo) & "  and  " & " " & _
                            "  scheme in (" & strAcTypeList & ") group by a.scheme, c.AccountName "
 
                     Else
@@ -57,7 +57,7 @@ Partial Public Class ClsReport2
                         " ,  c.AccountName from DepositMaster a,accounts b, accounttype c  Where a.Acno = b.Acno And " & _
                         " a.scheme = c.Code  and b.currencycode = c.currencycode And " & GetIsNullForSQL() & "(b.Status,0) <> 9 And " & _
                         " " & GetIsNullForSQL() & "(a.status,0) <>9  and  a.acno between " & dblStAcno & "  and " & dblEnAcNo & _
-                        "   " & " and  " & IIf(VB.Trim(arrColumnNo(intColumnNo)) = "", "", arrColumnNo(intColumnNo) & "  and  ") & " " & _
+                        "   " & " and  " & arrColumnNo(intColumnNo) & "  and  " & " " & _
                            "  scheme in (" & strAcTypeList & ") group by a.scheme, c.AccountName "
 
                     End If
