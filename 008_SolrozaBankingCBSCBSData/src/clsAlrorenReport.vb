@@ -332,7 +332,7 @@ AtEnd:
                             " and openingdate <= '" & GetDateStringForSQL(mDate, False) & "'"
             m_Dt = Me.OpenDataTable(strQuery, m_Dt, "", True)
 
-            Dim dtFyTrn As New DataTable
+            Dim dtFyTrn As DataTable
 
             m_dBal = New dBalances
 
