@@ -87,10 +87,8 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' The exception is wrapped with the method name and g_modName before it is rethrown to
             ' the caller.
-            If objCR.m_Report IsNot Nothing Then
-                objCR.m_Report.Close()
-                objCR.m_Report.Dispose()
-            End If
+            objCR.m_Report.Close()
+            objCR.m_Report.Dispose()
             Throw LANVOVEXError(ex, "GetCommemorativeStockHo", g_modName, True)
         End Try
     End Function
