@@ -118,7 +118,7 @@ Partial Public Class clsReport4
             ' When there are no rows, the method returns Nothing with blnData False, so callers
             ' must check blnData before using the result.
             If dt.Rows.Count = 0 Then
-                If obj.m_Report IsNot Nothing Then obj.m_Report.Close()
+                obj.m_Report.Close()
                 blnData = False
                 Return Nothing
             Else
