@@ -218,22 +218,18 @@ GetIsNullForSQL() & "((select top 1 closingbalance  from Balances where Acno = g
                     strReptypCondtn = "regdescr"
                     strGrpColTyp = "N"
                 End If
-                Try
-                    ' Only liqcode, one description column and the seven day columns are written,
-                    ' so the other description stays NULL. mRepType 1 writes liqdescr as a plain
-                    ' literal. Any other type writes regdescr with an N prefix, making it a
-                    ' Unicode literal. Doubling single quotes keeps a description such as O'Brien
-                    ' a valid literal.
-                    sSql = " insert into " & strTmpCompBal & " (liqcode," & strReptypCondtn & ",saturdaybal,fridaydaybal,thursdaybal,wednesdaybal,tuesdaybal,mondaybal,sundaybal) values (" & intInnerCntr & "," & strGrpColTyp & "'" & Replace(strGrpDescr, "'", "''") & "',0,0,0,0,0,0,0) "
+                ' Only liqcode, one description column and the seven day columns are written,
+                ' so the other description stays NULL. mRepType 1 writes liqdescr as a plain
+                ' literal. Any other type writes regdescr with an N prefix, making it a
+                ' Unicode literal. Doubling single quotes keeps a description such as O'Brien
+                ' a valid literal.
+                sSql = " insert into " & strTmpCompBal & " (liqcode," & strReptypCondtn & ",saturdaybal,fridaydaybal,thursdaybal,wednesdaybal,tuesdaybal,mondaybal,sundaybal) values (" & intInnerCntr & "," & strGrpColTyp & "'" & Replace(strGrpDescr, "'", "''") & "',0,0,0,0,0,0,0) "
 
-                    ' The work table's column widths were taken from the source query. A
-                    ' description longer than LiqDescr or regdescr makes this insert fail. The
-                    ' Catch then passes the error on, so the run fails instead of returning a
-                    ' report without this ratio row.
-                    ExecuteQuery(sSql, False, 180)
-                Catch exsql As Exception
-                    Throw
-                End Try
+                ' The work table's column widths were taken from the source query. A
+                ' description longer than LiqDescr or regdescr makes this insert fail. The
+                ' error reaches the outer Catch, so the run fails instead of returning a
+                ' report without this ratio row.
+                ExecuteQuery(sSql, False, 180)
                 If DBType = DataBaseTypeEnum.SQLSERVER Then
                     ' SQL Server form. The UPDATE ... FROM joins baseline totals (a, liqcode 1)
                     ' with source totals (b). Each day becomes abs(b) * 100 / abs(a). For example,
