@@ -93,13 +93,14 @@ Partial Public Class clsReport3
                             ' Rows whose currency has no Currency entry are dropped.
                             m_strSQL.Append(" ) a ,Currency c where a.currencycode=c.code ")
                         Else
+                            ' The balance as on pWorkingDate, selected as ClosingBal and converted again for TotAmtUSD.
+                            Dim strClosingBal As String = "nvl(nvl((select  closingbalance from balances where balances.acno=am.acno and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
+                                " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance)"
                             m_strSQL.Append("select * from " & _
                            "(with  clearbal as (select acno ,openingbalance from balances where trndate >='" & GetDateStringForSQL(pWorkingDate, False) & "' order by trndate) " & _
                            " Select M.BranchCode,BM.Name brName,M.ACno,M.Name,M.BaseType,m.actype, t.AlphaCode,T.AccountName ,m.currencycode, 0 TotOpAcs , OpeningBalance as OpeningBal , " & _
-                           " nvl(nvl((select  closingbalance from balances where balances.acno=am.acno and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
-                           " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance) as ClosingBal, " & _
-                           " (nvl(nvl((select  closingbalance from balances where balances.acno=am.acno and trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
-                           " (select openingbalance from clearbal where clearbal.acno =am.acno and rownum <2)),m.openingbalance) * (select nvl(notrate,1) from currency where code=m.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
+                           " " & strClosingBal & " as ClosingBal, " & _
+                           " (" & strClosingBal & " * (select nvl(notrate,1) from currency where code=m.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
                            ",ctc.Description CustTypeDescr  from Accounts M inner join BranchMaster BM on M.BranchCode = BM.Code " & _
                            " inner join customer c on M.CustomerNumber = C.Code " & _
                            " left outer join customertypecontrol ctc on c.customerType = ctc.customertype and c.basetype = ctc.basetype ,AccountMaster AM, AccountType T " & _
@@ -109,12 +110,13 @@ Partial Public Class clsReport3
                                 m_strSQL.Append(" And M.BranchCode = " & pBrCode)
                             End If
                             m_strSQL.Append(") a ")
+                            ' The deposit's balance as on pWorkingDate, selected as clearbalance and converted again for TotAmtUSD.
+                            Dim strFdClosingBal As String = "nvl((select f.closingbalance from fdbalances f where f.acno=m.acno and f.depositnumber=m.depositnumber and f.trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
+                                " nvl((select  f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and rownum <2 ),(nvl(depositamount,0)-nvl(partwithdrawal,0))))"
                             m_strSQL.Append(" union all select *from (with clearbal as (select *from fdbalances where trndate >'" & GetDateStringForSQL(pWorkingDate, False) & "' order by trndate) " & _
                                 " Select A.BranchCode,BM.Name brName,A.ACno,A.Name,A.BaseType,m.Scheme actype, t.AlphaCode,T.AccountName,a.currencycode , 0 TotOpAcs , OpeningBalance OpeningBal , " & _
-                                "nvl((select f.closingbalance from fdbalances f where f.acno=m.acno and f.depositnumber=m.depositnumber and f.trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
-                                " nvl((select  f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and rownum <2 ),(nvl(depositamount,0)-nvl(partwithdrawal,0)))) as  clearbalance " & _
-                                " ,(nvl((select f.closingbalance from fdbalances f where f.acno=m.acno and f.depositnumber=m.depositnumber and f.trndate='" & GetDateStringForSQL(pWorkingDate, False) & "'), " & _
-                                " nvl((select  f.closingbalance from clearbal f where f.acno=m.acno and f.depositnumber=m.depositnumber and rownum <2 ),(nvl(depositamount,0)-nvl(partwithdrawal,0)))) * (select nvl(notrate,1) from currency where code=a.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
+                                strFdClosingBal & " as  clearbalance " & _
+                                " ,(" & strFdClosingBal & " * (select nvl(notrate,1) from currency where code=a.currencycode) / " & dTotAmt & ") TotAmtUSD" & _
                                 ",ctc.Description CustTypeDescr  from Accounts A inner join BranchMaster BM on A.BranchCode = BM.Code " & _
                                 " inner join customer c on A.CustomerNumber = C.Code " & _
                                 " left outer join customertypecontrol ctc on c.customerType = ctc.customertype and c.basetype = ctc.basetype ,DepositMaster M,AccountType T " & _
