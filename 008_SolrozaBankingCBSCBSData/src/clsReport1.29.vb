@@ -141,27 +141,22 @@ Partial Public Class ClsReport1
                 AddToLog("GetNreReport", strsql)
                 dtOp = OpenDataTable(strsql)
                 rowInsert("InFlow1Above") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
-                strsql = "select " & GetIsNullForSQL() & "(sum(interestamount),0)/100000 from depositmaster " _
+                ' Counts deposits live at some point in the range: dated by mEnDate and either
+                ' closed within the range or still open at mEnDate (no closing date, or closing on
+                ' or after mEnDate). The short and long buckets differ only in the filter appended.
+                Dim strIntCredit As String = "select " & GetIsNullForSQL() & "(sum(interestamount),0)/100000 from depositmaster " _
                                    & " where ((depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
                                    & " and closingdate >='" & GetDateStringForSQL(mStDate) & "' and closingdate <='" & GetDateStringForSQL(mEnDate) & "') " _
                                    & " or (depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
                                    & " and (closingdate >='" & GetDateStringForSQL(mEnDate) & "' or closingdate is null))) " _
                                    & " and (" & GetIsNullForSQL() & "(status,0)=1 or " & GetIsNullForSQL() & "(status,0)=9) " _
-                                   & " and country = " & rowBal.Item("Code") & strOpeningbal
+                                   & " and country = " & rowBal.Item("Code")
+                strsql = strIntCredit & strOpeningbal
                 AddToLog("GetNreReport", strsql)
                 dtOp = OpenDataTable(strsql)
 
                 rowInsert("IntCredit6Less") = CDec(dtOp.Rows(0).Item(0)).ToString("0.00")
-                ' Counts deposits live at some point in the range: dated by mEnDate and either
-                ' closed within the range or still open at mEnDate (no closing date, or closing on
-                ' or after mEnDate).
-                strsql = "select " & GetIsNullForSQL() & "(sum(interestamount),0)/100000 from depositmaster " _
-                                   & " where ((depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
-                                   & " and closingdate >='" & GetDateStringForSQL(mStDate) & "' and closingdate <='" & GetDateStringForSQL(mEnDate) & "') " _
-                                   & " or (depositdate <= '" & GetDateStringForSQL(mEnDate) & "' " _
-                                   & " and (closingdate >='" & GetDateStringForSQL(mEnDate) & "' or closingdate is null))) " _
-                                   & " and (" & GetIsNullForSQL() & "(status,0)=1 or " & GetIsNullForSQL() & "(status,0)=9) " _
-                                   & " and country = " & rowBal.Item("Code") & strSql1
+                strsql = strIntCredit & strSql1
                 dtOp = New DataTable
                 AddToLog("GetNreReport", strsql)
                 dtOp = OpenDataTable(strsql)
