@@ -138,6 +138,12 @@ Partial Public Class ClsReport2
         Dim clsRep As New clsCallReport
         Try
             If clsRep.GetReport(13388, CType(1, RptFileTypeEnum), True) Then
+                ' With pStatus <> 0, closed accounts are kept when they closed between
+                ' pStClDate and pEnClDate; this text goes into every statement below, for
+                ' either bank nature.
+                If pStatus <> 0 Then
+                    closedCond = " and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' ))"
+                End If
                 ' For this bank nature the rows are first stored in a temporary table. That way
                 ' the guarantor query below and the main report read exactly the same set of
                 ' accounts.
@@ -145,11 +151,6 @@ Partial Public Class ClsReport2
                     ' A '#' prefix makes this a SQL Server local temporary table. The suffix uses
                     ' the 12-hour clock, so a run at 14:15:30 gives "#tmpLoanMatReg021530".
                     tempTable = "#tmpLoanMatReg" & Now.ToString("hhmmss")
-                    ' With pStatus <> 0, closed accounts are kept when they closed between
-                    ' pStClDate and pEnClDate; this text goes into every statement below.
-                    If pStatus <> 0 Then
-                        closedCond = " and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' ))"
-                    End If
                     ' baseType "5" lists term loans only. Any other value, including the default
                     ' "", also adds base type 4 limit accounts by renewal date.
                     If baseType = "5" Then
@@ -237,11 +238,6 @@ Partial Public Class ClsReport2
                 Else
                     ' Other bank natures use the same filters but leave out disbursement date,
                     ' remarks and account type, and have no guarantor subreport.
-                    ' With pStatus <> 0, closed accounts are kept when they closed between
-                    ' pStClDate and pEnClDate; this text goes into every statement below as well.
-                    If pStatus <> 0 Then
-                        closedCond = " and (a.status is null or a.status <> 9 or (a.status = 9 and a.closingdate between '" & GetDateStringForSQL(CDate(pStClDate), False) & "' and '" & GetDateStringForSQL(CDate(pEnClDate), False) & "' ))"
-                    End If
                     If baseType = "5" Then
                         If pStatus = 0 Then
                             'checking only working set
