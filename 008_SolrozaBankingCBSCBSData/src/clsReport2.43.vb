@@ -21,6 +21,8 @@ Partial Public Class ClsReport2
         Dim strTbl As String
         Dim strStmt As String
         Dim strRepTitle As String
+        Dim strCols As String
+        Dim strCond As String
         Try
 
             ' A range that starts on the working date reads DailyTransactions; any other start
@@ -39,30 +41,27 @@ Partial Public Class ClsReport2
 
                 ' Currency codes are compared through UPPER on both sides, so codes stored in
                 ' different case still join.
-                strsql = "select m.auto, a.acno, a.name as acname, d.depositnumber, d.depositamount, d.depositdate, a.branchcode, a.currencycode, a.actype, at.alphacode, b.name as Branchname, m.amount, m.trndate from " & strTbl & " m, accounts a, depositmaster d, branchmaster b, accounttype at where a.acno = d.acno And m.acno = d.acno And m.depositnumber = d.depositnumber and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode) and a.branchcode=b.code and UPPER(at.schemenature)='B' and at.basetype=6 "
-                strsql = strsql & " and m.vouchertype=" & 72
+                ' The column list and the conditions after the table name are shared with the
+                ' DailyTransactions half of the union below.
+                strCols = "select m.auto, a.acno, a.name as acname, d.depositnumber, d.depositamount, d.depositdate, a.branchcode, a.currencycode, a.actype, at.alphacode, b.name as Branchname, m.amount, m.trndate from "
+                strCond = " m, accounts a, depositmaster d, branchmaster b, accounttype at where a.acno = d.acno And m.acno = d.acno And m.depositnumber = d.depositnumber and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode) and a.branchcode=b.code and UPPER(at.schemenature)='B' and at.basetype=6 "
+                strCond = strCond & " and m.vouchertype=" & 72
 
                 ' A head office login sees every branch; any other login is limited to its own
                 ' branch.
                 If pLoginBranch <> HOBRANCHCODE Then
-                    strsql = strsql & " and a.branchcode = " & pLoginBranch
+                    strCond = strCond & " and a.branchcode = " & pLoginBranch
                 End If
 
                 ' BETWEEN includes both ends, so 100 to 200 matches 100 and 200. A start above
                 ' the end matches no rows and yields the empty-result path.
-                strsql = strsql & " and a.acno between " & dblStAcNo & " and " & dblEnAcNo
-                strsql = strsql & " and m.trndate between '" & GetDateStringForSQL(dtpStDate, False) & "' and '" & GetDateStringForSQL(dtpEnDate, False) & "' "
-                strsql = strsql & " and m.amount between " & dblStAmt & " and " & dblEnAmt
+                strCond = strCond & " and a.acno between " & dblStAcNo & " and " & dblEnAcNo
+                strCond = strCond & " and m.trndate between '" & GetDateStringForSQL(dtpStDate, False) & "' and '" & GetDateStringForSQL(dtpEnDate, False) & "' "
+                strCond = strCond & " and m.amount between " & dblStAmt & " and " & dblEnAmt
+                strsql = strCols & strTbl & strCond
 
                 If strTbl.Trim.ToUpper = "MONTHLYTRANSACTIONS" Then
-                    strsql = strsql & " Union select m.auto, a.acno, a.name as acname, d.depositnumber, d.depositamount, d.depositdate, a.branchcode, a.currencycode, a.actype, at.alphacode, b.name as Branchname, m.amount, m.trndate from DailyTransactions m, accounts a, depositmaster d, branchmaster b, accounttype at where a.acno = d.acno And m.acno = d.acno And m.depositnumber = d.depositnumber and a.actype=at.code and UPPER(a.currencycode)=UPPER(at.currencycode) and a.branchcode=b.code and UPPER(at.schemenature)='B' and at.basetype=6 "
-                    strsql = strsql & " and m.vouchertype=" & 72
-                    If pLoginBranch <> HOBRANCHCODE Then
-                        strsql = strsql & " and a.branchcode = " & pLoginBranch
-                    End If
-                    strsql = strsql & " and a.acno between " & dblStAcNo & " and " & dblEnAcNo
-                    strsql = strsql & " and m.trndate between '" & GetDateStringForSQL(dtpStDate, False) & "' and '" & GetDateStringForSQL(dtpEnDate, False) & "' "
-                    strsql = strsql & " and m.amount between " & dblStAmt & " and " & dblEnAmt
+                    strsql = strsql & " Union " & strCols & "DailyTransactions" & strCond
                 End If
                 ' The report receives rows already sorted by branch, type, currency and
                 ' account.
