@@ -49,18 +49,16 @@ Partial Public Class clsReport3
                     lToMonth = arrTo(0)
                     lToYr = arrTo(1)
 
-                    ' When both dates are in the same month and year and neither is the working
-                    ' date, only that month's table is read.
-                    If lFromyear = lToYr And lFromMonth = lToMonth And FromDate <> mworkingdate And ToDate <> mworkingdate Then
-                        TableName = GetTrnMonthTableName(FromDate, True)
-                        DDType = 1
-                    End If
-
-                    ' This covers ranges that cross a month or year boundary with neither end on the
-                    ' working date. Any case not matched here leaves DDType at 0 and takes the
-                    ' union path below.
-                    If (lFromyear <> lToYr Or lFromMonth <> lToMonth) And FromDate <> mworkingdate And ToDate <> mworkingdate Then
-                        TableName = "MonthlyTransactions"
+                    ' With neither end on the working date, one table is read: that month's table
+                    ' when both dates are in the same month and year, MonthlyTransactions for a
+                    ' range that crosses a month or year boundary. Any other case leaves DDType at
+                    ' 0 and takes the union path below.
+                    If FromDate <> mworkingdate And ToDate <> mworkingdate Then
+                        If lFromyear = lToYr And lFromMonth = lToMonth Then
+                            TableName = GetTrnMonthTableName(FromDate, True)
+                        Else
+                            TableName = "MonthlyTransactions"
+                        End If
                         DDType = 1
                     End If
                 End If
