@@ -50,7 +50,7 @@ Partial Public Class clsReport4
                 For Each scheme In aScheme
                     ' Hashtable.Add raises an error if the same scheme code appears twice in
                     ' strScheme, even in forms like "5" and "05".
-                    ihmScheme.Add(Val(scheme), getTablePeriodWiseDeposit(CInt(Val(scheme)), CDate(strDate).ToString("dd-MMM-yyyy")))
+                    ihmScheme.Add(Val(scheme), getTablePeriodWiseDeposit(CInt(Val(scheme)), CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US"))))
                 Next
                 ' Rewrites the scheme list as plain integers before it is placed inside IN
                 ' (...). For example, " 01, 5" becomes "1,5", and text that is not a number
@@ -112,11 +112,11 @@ Partial Public Class clsReport4
                                       "(select acno,Depositnumber,sum(Amount) revamt from " & tmpTableName & " group " & _
                                       " by acno,DepositNumber ) n on dm.acno = n.acno and dm.depositnumber = n.depositnumber " & _
                                       " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & _
-                                      CDate(strDate).ToString("dd-MMM-yyyy") & "'))" & _
-                                      " and DM.DepositDate <=' " & CDate(strDate).ToString("dd-MMM-yyyy") & "'" & _
+                                      CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'))" & _
+                                      " and DM.DepositDate <=' " & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'" & _
                                       " and DM.SCHEME = AT.Code" & _
                                       " and isnull(DM.periodmonth,0) <> 0 " & _
-                                      " And DM.scheme IN (" & strScheme & ")" & IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy") & "') ", " ") & _
+                                      " And DM.scheme IN (" & strScheme & ")" & IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "') ", " ") & _
                                       " group by AT.CODE,AT.ACCOUNTNAME,DM.periodmonth" & _
                                       " ORDER BY AT.CODE,AT.ACCOUNTNAME,DM.periodmonth "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -130,6 +130,7 @@ Partial Public Class clsReport4
                                    " and DM.SCHEME = AT.Code" & _
                                    " and nvl(DM.periodmonth,0) <> 0 " & _
                                    " And DM.scheme IN (" & strScheme & ")" & _
+                                   IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & GetDateStringForSQL(CDate(strDate), False) & "') ", " ") & _
                                    " group by AT.CODE,AT.ACCOUNTNAME,DM.periodmonth" & _
                                    " ORDER BY AT.CODE,AT.ACCOUNTNAME,DM.periodmonth "
                     End If
@@ -149,13 +150,13 @@ Partial Public Class clsReport4
                                       " from ACCOUNTTYPE AT , depositmaster DM  left outer join " & _
                                       "(select acno,Depositnumber,sum(Amount) revamt from " & tmpTableName & " group " & _
                                       " by acno,Depositnumber ) n on dm.acno = n.acno and dm.depositnumber = n.depositnumber " & _
-                                      " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & CDate(strDate).ToString("dd-MMM-yyyy") & "'))" & _
+                                      " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'))" & _
                                       " and DM.scheme IN (" & strScheme & ")" & _
                                       " and DM.SCHEME = AT.Code" & _
-                                      " and DM.DepositDate <='" & CDate(strDate).ToString("dd-MMM-yyyy") & _
+                                      " and DM.DepositDate <='" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & _
                                       "' and isnull(DM.periodmonth,0) = 0 " & _
                                       "and isnull(DM.PeriodDays,0) <> 0   " & _
-                                      IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy") & "') ", " ") & _
+                                      IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "') ", " ") & _
                                       " group by AT.CODE,AT.ACCOUNTNAME,DM.perioddays " & _
                                       " order by AT.CODE,AT.ACCOUNTNAME,DM.perioddays "
 
@@ -171,6 +172,7 @@ Partial Public Class clsReport4
                                       "and DM.DepositDate <='" & GetDateStringForSQL(CDate(strDate), False) & _
                                       "' and nvl(DM.periodmonth,0) = 0 " & _
                                       "and nvl(DM.PeriodDays,0) <> 0    " & _
+                                      IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & GetDateStringForSQL(CDate(strDate), False) & "') ", " ") & _
                                       "group by AT.CODE,AT.ACCOUNTNAME,DM.perioddays " & _
                                       " order by AT.CODE,AT.ACCOUNTNAME,DM.perioddays "
 
@@ -238,7 +240,7 @@ Partial Public Class clsReport4
 
             ' No report is returned when both period queries return no rows. Finally still
             ' drops the temp table.
-            If MonthData.Rows.Count = 0 AndAlso DaysData.Rows.Count = 0 Then
+            If MonthData Is Nothing OrElse DaysData Is Nothing OrElse (MonthData.Rows.Count = 0 AndAlso DaysData.Rows.Count = 0) Then
                 Return Nothing
             End If
 
@@ -256,7 +258,7 @@ Partial Public Class clsReport4
             MonthData = Nothing
             DaysData = Nothing
             ' Finally clears the scheme hashtable on every exit path.
-            ihmScheme.Clear()
+            If ihmScheme IsNot Nothing Then ihmScheme.Clear()
             ihmScheme = Nothing
             objHeader = Nothing
             ' The name is only set once the database type is known, so the drop runs whenever
@@ -331,7 +333,7 @@ Partial Public Class clsReport4
             AddToLog("PeriodWiseDeposit", strQuery.ToString)
             ' blnData tells the caller that the Nothing returned here means no rows were
             ' found.
-            If dtbFreezeAccounts.Rows.Count = 0 Then
+            If dtbFreezeAccounts Is Nothing OrElse dtbFreezeAccounts.Rows.Count = 0 Then
                 blnData = False
                 Return Nothing
             End If
@@ -397,7 +399,7 @@ Partial Public Class clsReport4
 
             ' blnData is only set to False, never to True, so its value on success is whatever
             ' the caller passed in.
-            If dtbCustFreeze.Rows.Count = 0 Then
+            If dtbCustFreeze Is Nothing OrElse dtbCustFreeze.Rows.Count = 0 Then
                 blnData = False
                 Return Nothing
             End If
