@@ -38,7 +38,7 @@ Partial Public Class clsReport4
             AddToLog("TDFallBack", strQuery) 'procedure is called with parameters
             ' An empty result sets blnData to False and leaves the function with no report, so the
             ' caller gets Nothing. Otherwise blnData keeps the value the caller passed in.
-            If tb1.Rows.Count = 0 Then 'accounting condition
+            If tb1 Is Nothing OrElse tb1.Rows.Count = 0 Then 'accounting condition
                 blnData = False 'values is set to boolean value
                 Exit Function 'function is exited
             End If 'if end
@@ -61,6 +61,15 @@ Partial Public Class clsReport4
             ' Finally runs on Exit Function as well as on an error.
             tb1 = Nothing 'Blank values are initialized
             objHeader = Nothing
+            If TDFallBack Is Nothing AndAlso Not objReplib1.m_Report Is Nothing Then
+                Try
+                    objReplib1.m_Report.Close() 'report close
+                Catch ex As Exception
+
+                End Try
+                objReplib1.m_Report.Dispose() 'report disposed
+                objReplib1.m_Report = Nothing
+            End If
         End Try 'try end
     End Function 'function end
     ''' <summary>
@@ -128,7 +137,7 @@ Partial Public Class clsReport4
             AddToLog("SecurityInsurance", strQuery)
             ' An empty result sets blnData to False and returns Nothing. Otherwise blnData keeps
             ' the caller's value.
-            If tb1.Rows.Count = 0 Then 'accounting condition
+            If tb1 Is Nothing OrElse tb1.Rows.Count = 0 Then 'accounting condition
                 blnData = False 'set the value 
                 Exit Function 'function is exited here
             End If 'if end
@@ -151,6 +160,15 @@ Partial Public Class clsReport4
         Finally 'finally block
             tb1 = Nothing 'table set to NULL
             objHeader = Nothing
+            If SecurityInsurance Is Nothing AndAlso Not objReplib1.m_Report Is Nothing Then
+                Try
+                    objReplib1.m_Report.Close() 'report close
+                Catch ex As Exception
+
+                End Try
+                objReplib1.m_Report.Dispose() 'report disposed
+                objReplib1.m_Report = Nothing
+            End If
         End Try 'try block end here
     End Function 'function end here
 
@@ -329,11 +347,11 @@ Partial Public Class clsReport4
         Catch ex As Exception 'exception handling is done here
             Throw LANVOVEXError(ex, "GetInWardReturn", g_modName, True) 'error log function is called here
         Finally 'finally block
-            ' A false blndata here means either the result was empty or an exception struck before
-            ' success when the caller passed False, so the report document is released rather than
+            ' A false blndata or an unset return value here means either the result was empty or an
+            ' exception struck before success, so the report document is released rather than
             ' left open. Close sits in its own Try so that Dispose still runs if Close fails, and
             ' m_Report is cleared so the disposed document is not handed out again.
-            If blndata = False Then
+            If blndata = False OrElse GetInWardReturn Is Nothing Then
                 If Not objReplib1.m_Report Is Nothing Then
                     Try 'try block is started for error handling
                         objReplib1.m_Report.Close() 'report close
