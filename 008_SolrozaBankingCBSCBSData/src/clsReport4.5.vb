@@ -54,6 +54,8 @@ Partial Public Class clsReport4
                 ' rows. The loan branch checks for rows first.
                 If mMainrs.Rows.Count <= 0 Then
                     blndata = False
+                    clsCallReport.m_Report.Close()
+                    clsCallReport.m_Report.Dispose()
                     Exit Function
                 End If
                 clsCallReport.m_Report.Database.Tables(0).SetDataSource(CType(mMainrs, DataTable))
@@ -78,7 +80,7 @@ Partial Public Class clsReport4
                     blndata = True
                     CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtbrname"), TextObject).Text = gStrRepHeader
                     CType(clsCallReport.m_Report.ReportDefinition.Areas("PageFooterArea1").Sections(0).ReportObjects("txtSysdate"), TextObject).Text = "System Date : " & mWorkingDate.ToString("dd/MM/yyyy") & " " & TimeOfDay.ToString("HH:mm") & " User Id : " & UserID & " / " & TerminalId
-                    CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Loan Interest Tally Report for Actype between" & lngStAcType & " and " & lngEnAcType
+                    CType(clsCallReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = "Loan Interest Tally Report for Actype between " & lngStAcType & " and " & lngEnAcType
                 Else
                     blndata = False
                     Exit Function
