@@ -23,9 +23,15 @@ Partial Public Class clsReport4
 		
 		Try
 	
-			' The table name is derived from FromDate alone, so every row comes from that one
-			' table whatever ToDate is.
+			' A range whose two ends map to the same table reads that table. Any other range reads
+			' monthlytrnview, with DailyTransactions added when it reaches the working date; both
+			' give the columns used below in the same order.
 			tblename = GetTrnMonthTableName(FromDate, True)
+			If tblename <> GetTrnMonthTableName(ToDate, True) Then
+				Dim mCols As String = "auto,trndate,branchcode,acno,depositnumber,status,type,crdr,actype,particulars,chequenumber,chequedate,vouchernumber,vouchertype,scrollid,tokenid,entrynode,operator,supervisor,authorised,currencycode,currencyamount,transactioncode"
+				tblename = "monthlytrnview"
+				If ToDate >= mworkingdate Then tblename = "(select " & mCols & " from DailyTransactions union all select " & mCols & " from monthlytrnview)"
+			End If
       
 		
 			If Rep.GetReport(10293, RptFileTypeEnum.ReportFile, True) = True Then
