@@ -135,8 +135,12 @@ Partial Public Class clsReport4
 
                         strSQL = " create table " & strTempAccTableName & _
                         " as select acno from accounts a where a.acno between " & pFAcNo & _
-                        " and " & pTAcNo & " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
-                        "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                        " and " & pTAcNo
+
+                        If mFAcOpenDate <> mworkingdate Then
+                            strSQL = strSQL & " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
+                            "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                        End If
 
                         If pIncludeCloseAc = 0 Then
                             strSQL = strSQL & " and (NVL(a.Status,0)<>9 or (a.Status=9 and a.closingdate > '" & GetDateStringForSQL(mTAcOpenDate, False) & "')) "
@@ -154,8 +158,8 @@ Partial Public Class clsReport4
                         ExecuteQuery(strSQL, True, 180)
 
                         strSQL = "create table " & strTempBalTableName & _
-                        " as select * from balances where acno in (select * from " & strTempAccTableName & ") and trndate between '" & _
-                        GetDateStringForSQL(mFAcOpenDate, False) & "' and '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                        " as select * from balances where acno in (select * from " & strTempAccTableName & ") and trndate >= '" & _
+                        GetDateStringForSQL(mTAcOpenDate, False) & "'"
                         ExecuteQuery(strSQL, True, 180)
                     Else
                         strTempAccTableName = "#tmpAccounts" & Now.ToString("ddmmyyhhmmssfftt") & terminalid
@@ -164,8 +168,12 @@ Partial Public Class clsReport4
 
                         strSQL = " select acno into " & strTempAccTableName & _
                             " from accounts a where a.acno between " & pFAcNo & _
-                            " and " & pTAcNo & "  and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
-                            "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "' and a.branchcode<>9999"
+                            " and " & pTAcNo & " and a.branchcode<>9999"
+
+                        If mFAcOpenDate <> mworkingdate Then
+                            strSQL = strSQL & " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
+                            "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                        End If
 
                         If pIncludeCloseAc = 0 Then
                             strSQL = strSQL & " and (isnull(a.Status,0)<>9 or (a.Status=9 and a.closingdate > '" & GetDateStringForSQL(mTAcOpenDate, False) & "')) "
@@ -192,8 +200,8 @@ Partial Public Class clsReport4
                         ExecuteQuery(strSQL, False, 180)
 
                         strSQL = "select * into " & strTempBalTableName & _
-                        " from balances where acno in (select * from " & strTempAccTableName & ") and trndate between '" & _
-                        GetDateStringForSQL(mFAcOpenDate, False) & "' and '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                        " from balances where acno in (select * from " & strTempAccTableName & ") and trndate >= '" & _
+                        GetDateStringForSQL(mTAcOpenDate, False) & "'"
                         ExecuteQuery(strSQL, False, 180)
                         'put primary key to acno, trndate
                         strSQL = "alter table " & strTempBalTableName & " alter column acno numeric(15,0) not null"
@@ -207,8 +215,8 @@ Partial Public Class clsReport4
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
 
                         strCustN = "nvl((select closingbalance from " & strTempBalTableName & " where acno=a.acno and trndate='" & GetDateStringForSQL(mTAcOpenDate, False) & _
-                        "' and rownum < 2), nvl((select openingbalance from " & strTempBalTableName & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & _
-                          "' and rownum < 2 ),  (nvl(a.openingbalance,0)))) Balance "
+                        "' and rownum < 2), nvl((select openingbalance from " & strTempBalTableName & " where acno=a.acno and trndate=(select min(trndate) from " & strTempBalTableName & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & _
+                          "') and rownum < 2 ),  (nvl(a.openingbalance,0)))) Balance "
                     Else
                         strCustN = "(select closingbalance= isnull((select top 1 closingbalance from " & strTempBalTableName & " where acno=a.acno and trndate='" & GetDateStringForSQL(mTAcOpenDate, False) & _
                         "'), isnull((select top 1 openingbalance from " & strTempBalTableName & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & _
