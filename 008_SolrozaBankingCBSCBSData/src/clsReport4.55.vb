@@ -143,10 +143,10 @@ Partial Public Class clsReport4
                 ' drawing power falls in neither filter.
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     If mOverdue = 1 Then
-                        strcond1 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1 ) " & _
+                        strcond1 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
                                    "or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        strcond1 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1) " & _
+                        strcond1 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
                                    "and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
                     End If
                 Else
