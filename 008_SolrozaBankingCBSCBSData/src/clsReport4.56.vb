@@ -121,7 +121,7 @@ Partial Public Class clsReport4
                     & " (select  sum(drawingpower) from limitaccount where  acno = a.acno and " & GetIsNullForSQL() & "(status,0)<>9) as drawingpowerL , " _
                     & " (select  sum(StockValue) from limitaccount where  acno = a.acno and " & GetIsNullForSQL() & "(status,0)<>9) as StockValue , " _
                     & " ln.loanmaturitydate as DueDate , " _
-                    & " b.ClearBalance as BALANCE,b.NPADate,ln.instalmentAmount as Inst_Amt,p.Overdue as OverDueAmt,0 as AdvanceAmt,(isnull(ln.DuePrinciple,0)-isnull(ln.RecPrinciple,0)) as OverduePrin,(isnull(ln.DueInterest,0)-isnull(ln.RecInterest,0)) as OverdueInt,(isnull(ln.DuePenal,0)-isnull(ln.RecPenal,0)) as OverduePenal,(isnull(ln.DueCharges,0)-isnull(ln.RecCharges,0)) as OverdueChg " _
+                    & " b.ClearBalance as BALANCE,b.NPADate,ln.instalmentAmount as Inst_Amt,p.Overdue as OverDueAmt,0 as AdvanceAmt,(" & GetIsNullForSQL() & "(ln.DuePrinciple,0)-" & GetIsNullForSQL() & "(ln.RecPrinciple,0)) as OverduePrin,(" & GetIsNullForSQL() & "(ln.DueInterest,0)-" & GetIsNullForSQL() & "(ln.RecInterest,0)) as OverdueInt,(" & GetIsNullForSQL() & "(ln.DuePenal,0)-" & GetIsNullForSQL() & "(ln.RecPenal,0)) as OverduePenal,(" & GetIsNullForSQL() & "(ln.DueCharges,0)-" & GetIsNullForSQL() & "(ln.RecCharges,0)) as OverdueChg " _
                     & " ,C1.ResPhone1,C1.ResPhone2 " _
                     & " from Accounts a ,accountmaster b,accounttype At,iNPAParameter INP," & strSQLAccountCode & ",IntRateMaster IR  " _
                     & " ,customer c1 " _
@@ -139,9 +139,9 @@ Partial Public Class clsReport4
                 ' limit match neither filter.
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     If mOverdue = 1 Then
-                        str2 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1 ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
+                        str2 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        str2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
+                        str2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
                     End If
                 Else
                     If mOverdue = 1 Then
