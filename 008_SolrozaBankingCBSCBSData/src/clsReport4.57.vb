@@ -32,6 +32,7 @@ Partial Public Class clsReport4
             ' for that month is not counted twice.
             strFromTrnMonthTable = GetTrnMonthTableName(mStDate, True)
             strToTrnMonthTable = GetTrnMonthTableName(mEndDate, True)
+            Dim strUnion As String = If(strFromTrnMonthTable = strToTrnMonthTable, " union ", " union all ")
             If DBType = 2 Then
                 ' The Oracle-style form (nvl, ROWNUM) is used when DBType is 2, and the
                 ' isnull/TOP form below is used otherwise. Both strings must be changed
@@ -49,7 +50,7 @@ Partial Public Class clsReport4
                     & " (select trn.acno, sum(trn.TotRecovery) as trnRecovery from " _
                     & " (select acno,sum(amount) as TotRecovery " _
                     & " from  " & strFromTrnMonthTable & "  where  CrDr<4 and TrnDate between " _
-                    & " '" & GetDateStringForSQL(mStDate, False) & "' and  '" & GetDateStringForSQL(mEndDate, False) & "' group by acno  union  select acno,sum(amount) as TotRecovery from  " & strToTrnMonthTable _
+                    & " '" & GetDateStringForSQL(mStDate, False) & "' and  '" & GetDateStringForSQL(mEndDate, False) & "' group by acno " & strUnion & " select acno,sum(amount) as TotRecovery from  " & strToTrnMonthTable _
                     & " where CrDr<4 and TrnDate between '" & GetDateStringForSQL(mStDate, False) & "' " _
                     & " and  '" & GetDateStringForSQL(mEndDate, False) & "' " _
                     & " group by acno ) trn group by trn.acno) T on t.acno=ln.acno " _
@@ -75,7 +76,7 @@ Partial Public Class clsReport4
                     & " (select trn.acno, sum(trn.TotRecovery) as trnRecovery from " _
                     & " (select acno,sum(amount) as TotRecovery " _
                     & " from  " & strFromTrnMonthTable & "  where  CrDr<4 and TrnDate between " _
-                    & " '" & GetDateStringForSQL(mStDate, False) & "' and  '" & GetDateStringForSQL(mEndDate, False) & "' group by acno  union  select acno,sum(amount) as TotRecovery from  " & strToTrnMonthTable _
+                    & " '" & GetDateStringForSQL(mStDate, False) & "' and  '" & GetDateStringForSQL(mEndDate, False) & "' group by acno " & strUnion & " select acno,sum(amount) as TotRecovery from  " & strToTrnMonthTable _
                     & " where CrDr<4 and TrnDate between '" & GetDateStringForSQL(mStDate, False) & "' " _
                     & " and  '" & GetDateStringForSQL(mEndDate, False) & "' " _
                     & " group by acno ) trn group by trn.acno) T on t.acno=ln.acno " _
