@@ -55,7 +55,7 @@ Partial Public Class clsReport4
                               "(" & mIsNull & "(interestamount,0)-" & mIsNull & "(interestpaid,0)) interestdue,maturityamount,maturitydate  " & _
                               "from Accounts a, depositmaster d left outer join IncomeTax IT on D.ITCode = IT.Code  where d.acno = a.acno " & condn & " and " & _
                               "((" & mIsNull & "(d.status,0) <> 9) or (" & mIsNull & "(d.status,0)=9 and D.ClosingDate > (select Max(YearEndDate) from yearenddates))) " & _
-                              " and (select sum(fiscalamount) from depositmaster b,accounts a where b.acno = a.acno and b.acno=d.acno and ((" & mIsNull & "(d.status,0) <> 9) or (" & mIsNull & "(d.status,0)=9 and D.ClosingDate > (select Max(YearEndDate) from yearenddates))) group by a.customernumber)" & _
+                              " and (select sum(fiscalamount) from depositmaster b,accounts a where b.acno = a.acno and b.acno=d.acno and ((" & mIsNull & "(b.status,0) <> 9) or (" & mIsNull & "(b.status,0)=9 and b.ClosingDate > (select Max(YearEndDate) from yearenddates))) group by a.customernumber)" & _
                               " between " & mStartDepAmt & " and " & mEndDepAmt & " order by D.AcNo,Customernumber,depositnumber "
                 Case 5
                     ' Same test as option 4, summed straight from depositmaster by account number.
@@ -63,7 +63,7 @@ Partial Public Class clsReport4
                               "(" & mIsNull & "(interestamount,0)-" & mIsNull & "(interestpaid,0)) interestdue,maturityamount,maturitydate  " & _
                               "from Accounts a, depositmaster d left outer join IncomeTax IT on D.ITCode = IT.Code  where d.acno = a.acno " & condn & " and " & _
                               "((" & mIsNull & "(d.status,0) <> 9) or (" & mIsNull & "(d.status,0)=9 and D.ClosingDate > (select Max(YearEndDate) from yearenddates))) " & _
-                              " and (select sum(fiscalamount) from depositmaster where acno=d.acno and ((" & mIsNull & "(d.status,0) <> 9) or (" & mIsNull & "(d.status,0)=9 and D.ClosingDate > (select Max(YearEndDate) from yearenddates))) group by acno)" & _
+                              " and (select sum(fiscalamount) from depositmaster where acno=d.acno and ((" & mIsNull & "(depositmaster.status,0) <> 9) or (" & mIsNull & "(depositmaster.status,0)=9 and depositmaster.ClosingDate > (select Max(YearEndDate) from yearenddates))) group by acno)" & _
                               " between " & mStartDepAmt & " and " & mEndDepAmt & " order by D.AcNo,Customernumber,depositnumber "
                 Case 3
                     ' The amount range does not apply here; every qualifying deposit is listed.
