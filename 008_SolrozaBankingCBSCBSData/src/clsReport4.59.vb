@@ -37,7 +37,7 @@ Partial Public Class clsReport4
             str = Nothing
 
             If mbranchcode <> (HOBRANCHCODE) Then
-                strQ &= strFilter & " and d.branchcode = " & mbranchcode
+                strFilter &= " and a.branchcode = " & mbranchcode
             End If
 
             ' The two branches build the same query in two SQL dialects: NVL versus isnull,
@@ -55,7 +55,7 @@ Partial Public Class clsReport4
                 ' pFDate, then the opening balance of the first later balances row, then the
                 ' account's opening balance. When pFDate is the working date,
                 ' AccountMaster.ClearBalance is used instead.
-                strDisbursementSel &= "), NVL((Select * From (selectopeningbalance from balances where acno=a.acno and a.branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(pFDate, False) & "' order by trndate) Where RowNum<= 1), (select openingbalance from accounts where acno=a.acno)))) "
+                strDisbursementSel &= "), NVL((Select * From (select openingbalance from balances where acno=a.acno and a.branchcode=" & mbranchcode & " and trndate>'" & GetDateStringForSQL(pFDate, False) & "' order by trndate) Where RowNum<= 1), (select openingbalance from accounts where acno=a.acno)))) "
                 strDisbursementSel &= "end) "
                 ' If an account has no debit rows or no credit rows, MonthlyDebit or
                 ' MonthlyCredit is NULL. The subtraction is then NULL, the comparison is not
@@ -105,15 +105,15 @@ Partial Public Class clsReport4
                                 " where NVL(status,0)=0 and NVL(Authorised,0)=1 and Crdr < 4 and type <> 21 and type < 26 and trndate ='" & GetDateStringForSQL(pFDate, False) & "' and Acno=a.Acno " & _
                                 " ) a order by trndate desc) Where RowNum <=1)) end) end LastPaymentDate , " & _
                                 " Case when " & strDisbursementSel & " > 0 " & _
-                          " then (Case when LD.LoanMaturityDate <= '" & GetDateStringForSQL(pFDate, False) & "'" & " then to_Date(LoanMaturityDate) - to_Date('" & GetDateStringForSQL(pFDate, False) & "')" & _
-                          " else to_Date(Select * from (select trndate from (select trndate from " & _
+                          " then (Case when LD.LoanMaturityDate <= '" & GetDateStringForSQL(pFDate, False) & "'" & " then to_Date('" & GetDateStringForSQL(pFDate, False) & "') - to_Date(LoanMaturityDate)" & _
+                          " else to_Date('" & GetDateStringForSQL(pFDate, False) & "') - (Select * from (select trndate from (select trndate from " & _
                                 " MonthlyTransactions " & _
                                 " MT " & _
                                 " where NVL(status,0)=0 and NVL(Authorised,0)=1 and Crdr < 4 and type <> 21 and type < 26 and trndate <='" & GetDateStringForSQL(pFDate, False) & "' and Acno=a.Acno " & _
                                   " union select trndate from " & _
                                 " DailyTransactions " & _
                                 " MT where NVL(status,0)=0 and NVL(Authorised,0)=1 and Crdr < 4 and type <> 21 and type < 26 and trndate ='" & GetDateStringForSQL(pFDate, False) & "' and Acno=a.Acno " & _
-                                " ) a order by trndate desc) Where RowNum<=1) - to_Date('" & GetDateStringForSQL(pFDate, False) & "')" & _
+                                " ) a order by trndate desc) Where RowNum<=1)" & _
                                 " end) " & _
                                "else 0 end" & _
                                 " PmtDelayDays, " & _
@@ -144,7 +144,7 @@ Partial Public Class clsReport4
                                 " MonthlyTransactions" & _
                                 " where NVL(status,0)=0 and NVL(Authorised,0)=1 and Crdr < 4 and trndate <='" & GetDateStringForSQL(pFDate, False) & "' group by AcNo) MonthlyCredit on A.Acno = MonthlyCredit.AcNo " & _
                           "  where Basetype in (5) and (a.Status <> 9 and a.openingdate <= '" & GetDateStringForSQL(pFDate, False) & "' or (a.closingdate > '" & GetDateStringForSQL(pFDate, False) & "' and a.Status = 9))  " & _
-                            " and LD.Principle >= " & pLoanSanc & _
+                            " and LD.Principle >= " & pLoanSanc & strFilter & _
                             " and (case when '" & GetDateStringForSQL(mworkingdate, False) & "' = '" & GetDateStringForSQL(pFDate, False) & "' then NVL(Am.ClearBalance,0) else (select closingbalance= NVL((select NVL(closingbalance,0) from balances where acno=a.acno and a.branchcode=" & mbranchcode & " and trndate='" & GetDateStringForSQL(mworkingdate, False) & "'"
                 ' The final non-zero balance test uses the balance as of mworkingdate, not
                 ' pFDate. It uses the same fallback order as the overdue expression.
@@ -246,7 +246,7 @@ Partial Public Class clsReport4
                                 " MonthlyTransactions" & _
                                 " where isnull(status,0)=0 and isnull(Authorised,0)=1 and Crdr < 4 and trndate <='" & pFDate.ToString(SQLDATEFORMAT(False)) & "' group by AcNo) MonthlyCredit on A.Acno = MonthlyCredit.AcNo " & _
                           "  where Basetype in (5) and (a.Status <> 9 and a.openingdate <= '" & pFDate.ToString(SQLDATEFORMAT(False)) & "' or (a.closingdate > '" & pFDate.ToString(SQLDATEFORMAT(False)) & "' and a.Status = 9))  " & _
-                            " and LD.Principle >= " & pLoanSanc & _
+                            " and LD.Principle >= " & pLoanSanc & strFilter & _
                             " and (case when '" & mworkingdate.ToString(SQLDATEFORMAT(False)) & "' = '" & pFDate.ToString(SQLDATEFORMAT(False)) & "' then isnull(Am.ClearBalance,0) else (select closingbalance= isnull((select isnull(closingbalance,0) from balances where acno=a.acno and a.branchcode=" & mbranchcode & " and trndate='" & mworkingdate.ToString(SQLDATEFORMAT(False)) & "'"
                 ' Rows are kept only when the mworkingdate balance is non-zero. When
                 ' mworkingdate equals pFDate, that balance is AccountMaster.ClearBalance.
