@@ -127,7 +127,7 @@ Partial Public Class clsReport4
                             & "a.inoperativeperiod,  a.DormentPeriod,m.pendingclg,m.draftclg,m.accumulatedint, " _
                             & " a.Code , a.AccountName, to_date(" & strEndDate & ") - to_date(m.LastOperationDate)  as DiffDays,a.AlphaCode,a.CurrencyCode, " _
                             & " nvl((select closingbalance from balances where acno=ac.acno and trndate='" & Me.GetDateStringForSQL(mRepDate, False) & "' and rownum < 2),  " _
-                            & "nvl((select openingbalance from balances where acno=ac.acno and trndate>'" & Me.GetDateStringForSQL(mRepDate, False) & "' and rownum < 2 ),  " _
+                            & "nvl((select openingbalance from balances where acno=ac.acno and trndate=(select min(trndate) from balances where acno=ac.acno and trndate>'" & Me.GetDateStringForSQL(mRepDate, False) & "') and rownum < 2 ),  " _
                             & "(nvl(ac.openingbalance,0)))) clearbalance "
                 Else
                     ' On SQL Server, accounts of base type 11 count days from their latest locker
