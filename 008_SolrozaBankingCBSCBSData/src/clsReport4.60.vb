@@ -28,7 +28,7 @@ Partial Public Class clsReport4
         Dim RecPrinciple As Double
         Dim StrTrn As String = "", StrDepAc As String = ""
         Dim dtRecPrinciple As DataTable
-        repTable = "tmpLossLoan"
+        repTable = "tmpLossLoan" & terminalid
         ClsRep = New clsCallReport
         RecovAmt = 0
         LossAmount = 0
@@ -44,7 +44,7 @@ Partial Public Class clsReport4
         Try
 
             If Not mbranchcode = HOBRANCHCODE Then
-                mCriteria = mCriteria & mCriteria & " and d.branchcode = " & mbranchcode
+                mCriteria = mCriteria & mCriteria & " and a.branchcode = " & mbranchcode
             End If
 
             'New Code to involve Sanction Amount
@@ -60,6 +60,7 @@ Partial Public Class clsReport4
             If Not loanType = 0 Then
                 StrDepAc += " and at.code=" & loanType
             End If
+            StrDepAc += mCriteria
             dt = OpenDataTable(StrDepAc, "", True)
 
             ' Oracle and SQL Server need different column types. Column names must match those
@@ -111,6 +112,8 @@ Partial Public Class clsReport4
                         ' first one where the running total reaches the principal recovered. That
                         ' instalment is the oldest one not fully covered by repayments, so its
                         ' date marks where arrears begin.
+                        LossAmount = 0
+                        loanaccbals = LoanSactAmount
                         For Each drg As DataRow In dtRecPrinciple.Rows
                             If Not IsDBNull(drg("PrincipleBreakup")) Then
                                 RecovAmt = RecovAmt + drg("PrincipleBreakup")
@@ -127,6 +130,7 @@ Partial Public Class clsReport4
                                 ' mDate puts all of Total into Bad.
                                 If Days > 90 Then
                                     LossAmount = LoanSactAmount
+                                    loanaccbals = 0
                                     Exit For
                                 Else
                                     ' Within 90 days, Bad is the scheduled principal from the
@@ -175,8 +179,8 @@ Partial Public Class clsReport4
                 Return Nothing
             End If
             If ClsRep.GetReport(10194, RptFileTypeEnum.CrystalReport, True) Then
-                ' Any failure while binding data or setting layout and header text is ignored, and
-                ' the report is still returned.
+                ' Any failure while binding data or setting layout and header text is passed on, and
+                ' no report is returned.
                 Try
                     With ClsRep.m_Report
                         .Database.Tables(0).SetDataSource(dtData)
@@ -205,6 +209,7 @@ Partial Public Class clsReport4
                         CType(.ReportDefinition.Areas(1).Sections(0).ReportObjects.Item("txtRepTitle"), TextObject).Text = "LOSS LOAN REGISTER AS ON " & CDate(ExecuteScalar("select regiondate from regiondatemst where englishdate='" & mDate.ToString(SQLDATEFORMAT(False)) & "'", True)).ToString("yyyy/MM/dd") & "  " & mDate.ToString("MM/dd/yyyy")
                     End With
                 Catch ex As Exception
+                    Throw
                 End Try
             Else
                 Return Nothing
