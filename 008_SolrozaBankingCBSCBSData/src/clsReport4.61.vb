@@ -114,7 +114,7 @@ Partial Public Class clsReport4
            " and " & GetIsNullForSQL() & "(a.status,0) <> 9 and " & GetIsNullForSQL() & "(trn.status,0)=0 " & _
            " and trn.acno between " & mFromAcno & " and " & mToAcno & _
            " and trn.trndate between '" & GetDateStringForSQL(mStTrnDt, False) & "' and '" & GetDateStringForSQL(mEndTrnDt, False) & "'" & _
-           " and c1.empid between " & mFEmpid & " and " & mTEmpid & " order  by trn.acno,trn.trndate"
+           IIf(mFEmpid = 0 AndAlso mTEmpid = 0, "", " and c1.empid between " & mFEmpid & " and " & mTEmpid) & " order  by trn.acno,trn.trndate"
             dtTable = OpenDataTable(aStr, dtTable, "", True)
 
             If dtTable.Rows.Count <= 0 Then blnData = False : Return Nothing
