@@ -87,7 +87,7 @@ Partial Public Class clsReport4
                         End If
                         ' Takes the opening balance of a row dated after the period. It is used
                         ' below when the period itself has no balance rows.
-                        dtKccbal = OpenDataTable("select " & GetIsNullForSQL() & "(openingbalance,0) from balances where acno = " & dr("acno") & " and trndate > '" & GetDateStringForSQL(mToDate, False) & "' and RowNum<=1 ", "", True)
+                        dtKccbal = OpenDataTable("select * from (select " & GetIsNullForSQL() & "(openingbalance,0) from balances where acno = " & dr("acno") & " and trndate > '" & GetDateStringForSQL(mToDate, False) & "' order by trndate) where RowNum<=1 ", "", True)
                     Else
 
                         If mAdvanceBorro = 2 Then
@@ -99,7 +99,7 @@ Partial Public Class clsReport4
                             KccMaxDate = ExecuteScalar("select top 1 cast(isnull(case when abs(openingbalance) < abs(closingbalance) then Closingbalance else OpeningBalance end,0) as varchar) +'*'+ convert(varchar,trndate,111) from balances ba where acno = " & dr("acno") & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' and (case when abs(openingbalance) < abs(closingbalance) then abs(Closingbalance) else abs(OpeningBalance) end) =(select max(case when abs(openingbalance) < abs(closingbalance) then abs(Closingbalance) else abs(OpeningBalance) end ) from balances where acno = " & dr("acno") & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "') order by trndate desc ", True)
                             KccBalance = ExecuteScalar("select top 1 cast(isnull(case when abs(openingbalance) > abs(closingbalance) then Closingbalance else OpeningBalance end,0) as varchar) +'*'+ convert(varchar,trndate,111) from balances ba where acno = " & dr("acno") & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' and (case when abs(openingbalance) > abs(closingbalance) then abs(Closingbalance) else abs(OpeningBalance) end) =(select min(case when abs(openingbalance) > abs(closingbalance) then abs(Closingbalance) else abs(OpeningBalance) end ) from balances where acno = " & dr("acno") & " and trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "') order by trndate desc ", True)
                         End If
-                        dtKccbal = OpenDataTable("select top 1 " & GetIsNullForSQL() & "(openingbalance,0) from balances where acno = " & dr("acno") & " and trndate > '" & GetDateStringForSQL(mToDate, False) & "'", "", True)
+                        dtKccbal = OpenDataTable("select top 1 " & GetIsNullForSQL() & "(openingbalance,0) from balances where acno = " & dr("acno") & " and trndate > '" & GetDateStringForSQL(mToDate, False) & "' order by trndate", "", True)
                     End If
                     ' An empty or Nothing result means the account has no balances row inside the
                     ' period.
@@ -130,7 +130,7 @@ Partial Public Class clsReport4
                         If mAdvanceBorro = 2 Then
                             dr("MaxTrnDate") = Split(KccBalance, "*")(1)
                         Else
-                            dr("MaxTrnDate") = mFromDate.ToString("dd/MM/yyyy")
+                            dr("MaxTrnDate") = Split(KccMaxDate, "*")(1)
                         End If
                     Else
                         ' Same fallback as for the minimum, so both columns show the same carried
