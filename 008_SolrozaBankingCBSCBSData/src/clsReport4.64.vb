@@ -32,6 +32,7 @@ Partial Public Class clsReport4
                 ' list is pasted straight into the IN clause below. Nothing is treated as an
                 ' empty list.
                 mActypeStr = System.Text.RegularExpressions.Regex.Replace(If(mActypeStr, ""), "[^0-9,\s]", "")
+                If mActypeStr.Trim() = "" Then mActypeStr = "NULL"
 
                 ' The advance sheet groups by instalment date; the normal sheet groups by the
                 ' type 2 interest rate. Only unpaid instalments count, and both range dates
@@ -101,7 +102,7 @@ Partial Public Class clsReport4
                     ' first '-', so "12-34" gives "12". Instr and charindex cover Oracle and
                     ' the other database.
                     strQuery = " select " & GetSubStringForSQL() & "(acm.OldAcno,1," & _
-                               IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "Instr(acm.OldAcno,'-')", "charindex('-',acm.OldAcno)") & _
+                               IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "Instr(acm.OldAcno || '-','-')", "charindex('-',acm.OldAcno + '-')") & _
                                " - 1) as OldAcno ," & _
                                "" & GetIsNullForSQL() & "(t.NoofAutomaticRenewal,999) as NoofAutomaticRenewal,d.auto,t.code,t.AlphaCode,t.AccountName,a.acno,a.Name, d.crdr,d.Amount,d.Particulars, " & _
                                " " & GetIsNullForSQL() & "(c.DrawalNo,0) as DrawalNo,d.ValueDate , d.TrnDate,  " & _
@@ -124,7 +125,7 @@ Partial Public Class clsReport4
                     ' Other selections match on the borrower account instead. They also limit
                     ' rows to this branch and to positive trnauto.
                     strQuery = "select " & GetSubStringForSQL() & "(acm.OldAcno,1," & _
-                      IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "Instr(acm.OldAcno,'-')", "charindex('-',acm.OldAcno)") & _
+                      IIf(DBType = EnumClass.DataBaseTypeEnum.Oracle, "Instr(acm.OldAcno || '-','-')", "charindex('-',acm.OldAcno + '-')") & _
                       " - 1) as OldAcno," & _
                       "" & GetIsNullForSQL() & "(t.NoofAutomaticRenewal,999) as NoofAutomaticRenewal,d.auto,t.code,t.AlphaCode,t.AccountName,a.acno,a.Name, d.crdr,d.Amount,d.Particulars, " & _
                       " " & GetIsNullForSQL() & "(c.DrawalNo,0) as DrawalNo,d.ValueDate ,d.trndate, " & _
@@ -171,8 +172,8 @@ Partial Public Class clsReport4
                                 drrow("OldAcno") = IIf(IsDBNull(row("OldAcno")), 0, row("OldAcno"))
                                 drrow("opr") = IIf(IsDBNull(row("opr")), "", row("opr"))
                                 drrow("sup") = IIf(IsDBNull(row("sup")), "", row("sup"))
-                                ' NoofAutomaticRenewal is not set above, so it stays null in
-                                ' every paired row.
+                                drrow("NoofAutomaticRenewal") = IIf(IsDBNull(row("NoofAutomaticRenewal")), 0, row("NoofAutomaticRenewal"))
+                                ' NoofAutomaticRenewal is copied into every paired row.
                                 dt.Rows.Add(drrow)
                             Next
 
