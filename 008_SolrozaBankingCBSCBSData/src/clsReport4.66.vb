@@ -54,7 +54,7 @@ Partial Public Class clsReport4
 
                 ' Oracle has no TOP, so each rate lookup nests an ordered select under RowNum<=1
                 ' to take the earliest matching row. A missing rate becomes 0.
-                strSql = "(Select * From (Select " & IIf(mIsBorrower, 1, 0) & " as VouType, at.glaccountnumber, " & GetIsNullForSQL() & "(c.Acno,0) as CFAAcno, " & _
+                strSql = "Select * From (Select " & IIf(mIsBorrower, 1, 0) & " as VouType, at.glaccountnumber, " & GetIsNullForSQL() & "(c.Acno,0) as CFAAcno, " & _
                     "" & GetIsNullForSQL() & "(c.BorrowerAcNo,0) as BorrowerAcNo ,c.CurrentAcNo,c.RBIAcNo, cu.resaddress1, cu.resaddress2, " & _
                     "cu.resaddress3, cu.resCity, cu.respin, '" & mworkingdate & "' as WorkingDate, at.alphacode," & _
                     "at.accountName,a.Name " & " ," & GetIsNullForSQL() & "((Select * From (Select rate1 from intratemaster " & _
@@ -71,12 +71,12 @@ Partial Public Class clsReport4
                     " accounttype at , Customer cu " & " where a.customernumber = cu.code and c.TDBatchNumber = m.TDBatchNumber and m.TrnDate = c.TrnDate and " & _
                     " m.actype = at.code and m.acno = a.acno and m.status = 0  " & _
                     " and c.TDBatchNumber = " & mTDBatchNo & " and m.TrnDate = '" & GetDateStringForSQL(mTrnDate, False) & "' and c.BranchCode = " & _
-                    mbranchcode & " " & IIf(mIsBorrower, IIf(mCredit = 0, " order by m.crdr ", " order by m.crdr desc ) Where RowNum<=1 "), "") & " "
+                    mbranchcode & " " & IIf(mIsBorrower, IIf(mCredit = 0, " order by m.crdr ", " order by m.crdr desc "), "") & " ) Where RowNum<=1 "
 
             Else
                 ' And binds tighter than Or, so this branch runs unless mForInterest is True and
                 ' mAdvicePrint is False. Only an interest voucher falls through to the plain
-                ' daily-transaction query.
+                ' transaction query.
                 If mForInterest = False Or mForInterest = True And mAdvicePrint = True Then
                     If mIsBorrower Then
                         mAcTypeStr = " (SElect  Substring(p.OldAcNo,1,charindex('-',p.OldAcNo)-1)   from AccountMapping p   where p.acno = c.BorrowerAcNo)"
@@ -103,7 +103,7 @@ Partial Public Class clsReport4
                        mbranchcode & " " & IIf(mTrnAuto <> 0 And mForInterest = True And mAdvicePrint = True, " and c.dailyauto = " & mTrnAuto & " and m.auto =c.dailyauto ", "") & " " & _
                     IIf(mIsBorrower, IIf(mCredit = 0, " order by m.crdr ", " order by m.crdr desc "), " and isborrowertype = 0 ") & " "
                 Else
-                    ' The left join keeps daily rows that have no CFA record, with null c columns.
+                    ' The left join keeps transaction rows that have no CFA record, with null c columns.
                     ' Borrower account types show their GL account number in place of acno.
                     strSql = " select 0 as Voutype," & _
                     "t.glaccountnumber,c.Acno as cfaacno,c.borroweracno,c.currentacno,c.rbiacno," & _
@@ -113,7 +113,7 @@ Partial Public Class clsReport4
                     "case when " & GetIsNullForSQL() & "(t.borroweractype,0) <> 0 then t.glaccountnumber when " & GetIsNullForSQL() & "(t.isborrowertype,0) = 1 then t.glaccountnumber else m.acno end as acno, " & _
                     " " & GetIsNullForSQL() & "(c.IsBorrowingTrn,0) as IsBorrowingTrn ,c.crdr as cfacrdr,m.Crdr as mCrdr,m.auto,m.ValueDate as AsOnDate,m.trndate as transferdate,m.amount,m.particulars, " & _
                       " (SElect  Substring(p.OldAcNo,1,charindex('-',p.OldAcNo)-1)   from AccountMapping p    where p.acno = m.acno )   as FieldAcType    " & _
-                   "from dailytransactions m left outer join cfatransactions c on c.tdbatchnumber = m.tdbatchnumber and m.trndate = c.trndate" & _
+                   "from " & IIf(mTrnDate = mworkingdate, "dailytransactions", GetTrnMonthTableName(mTrnDate, True)) & " m left outer join cfatransactions c on c.tdbatchnumber = m.tdbatchnumber and m.trndate = c.trndate" & _
                     " and c.dailyauto=m.auto " & _
                     " ,accounttype t ,accounts a " & _
                     "where a.acno =m.acno and  m.actype = t.code And m.tdbatchnumber = " & mTDBatchNo & " " & _
@@ -198,10 +198,10 @@ Partial Public Class clsReport4
                         Try
                             ' Subreports(0) is assumed to be the borrower subreport bound just
                             ' above.
-                            rptObj.m_Report.Subreports(0).DataDefinition.FormulaFields("mBorroName").Text = " '" & AcName & "' "
+                            rptObj.m_Report.Subreports(0).DataDefinition.FormulaFields("mBorroName").Text = " '" & Replace(AcName, "'", "''") & "' "
 
 
-                            rptObj.m_Report.Subreports(0).DataDefinition.FormulaFields("mCurName").Text = " '" & mCurName & "' "
+                            rptObj.m_Report.Subreports(0).DataDefinition.FormulaFields("mCurName").Text = " '" & Replace(mCurName, "'", "''") & "' "
                             ' Option Strict Off lets the Double be converted implicitly to the
                             ' formula text.
                             rptObj.m_Report.Subreports(0).DataDefinition.FormulaFields("BorrGLAcNO").Text = mBorroGLAcNo
@@ -210,8 +210,8 @@ Partial Public Class clsReport4
                     End If
                     ' The main report's mCurName receives mBorroName, and its mBorroName receives
                     ' AcName.
-                    rptObj.m_Report.DataDefinition.FormulaFields("mCurName").Text = " '" & mBorroName & "' "
-                    rptObj.m_Report.DataDefinition.FormulaFields("mBorroName").Text = " '" & AcName & "' "
+                    rptObj.m_Report.DataDefinition.FormulaFields("mCurName").Text = " '" & Replace(mBorroName, "'", "''") & "' "
+                    rptObj.m_Report.DataDefinition.FormulaFields("mBorroName").Text = " '" & Replace(AcName, "'", "''") & "' "
                 Catch ex As Exception
                 End Try
 
