@@ -275,6 +275,7 @@ Partial Public Class clsReport4
             End If
             AddToLog("GetCustomerCardTransactionList", mstrSQLQuery)
             If dtTemp.Rows.Count = 0 Then
+                If clsCallReport.m_Report IsNot Nothing Then clsCallReport.m_Report.Close() : clsCallReport.m_Report.Dispose()
                 blnData = False : Return Nothing
             End If
 
