@@ -261,8 +261,8 @@ Partial Public Class clsReport4 : Inherits clsCommon
                                & " where a.Acno = lm.AcNo and lm.acno = ld.acno and a.acno = ld.acno and " & GetIsNullForSQL() & "(lm.Status,0) <> 9  " _
                                & " and  a.Acno >= " & mFAcNo & " and a.Acno <= " & mTAcNo _
                                & "   and a.Actype = c.Code and a.BranchCode = " & BranchId & " and " & GetIsNullForSQL() & "(a.status,0) <> 9 " _
-                               & "   Group by  a.Acno , a.Name,lm.DrawingPower,c.AlphaCode ) tab, " _
-                               & " (select acno,sum(Amount) as amount from limitaccount where status <> 9 and " & GetIsNullForSQL() & "(todatint,0) = 0  " _
+                               & "   Group by  a.Acno , a.Name,c.AlphaCode ) tab, " _
+                               & " (select acno,sum(Amount) as amount from limitaccount where " & GetIsNullForSQL() & "(status,0) <> 9 and " & GetIsNullForSQL() & "(todatint,0) = 0  " _
                                & " and acno between " & mFAcNo & " and " & mTAcNo & " " _
                                & " group by acno ) lm,loandetails ld " _
                                & " where tab.AccountNo = lm.acno and tab.AccountNo = ld.acno " _
