@@ -28,7 +28,7 @@ Partial Public Class clsReport4
         If Me.DBType = 1 Then
             tempTable = "#TmpForDenomation"
         Else
-            tempTable = "TmpForDenomation"
+            tempTable = "TmpForDenomation" & Guid.NewGuid().ToString("N").Substring(0, 14)
             ' CREATE TABLE AS fails if the table already exists, so any leftover copy is dropped
             ' first.
             DropTableExist(tempTable, True)
@@ -233,13 +233,23 @@ Partial Public Class clsReport4
       " NumberC5000 , " & _
       "  " & _
       " ((select  " & _
+      GetIsNullForSQL() & "(sum(c.C5000),0) " & _
+      " from Cashier  c where c.BranchCode = u.BranchCode    " & _
+      " and C.code = u.code  " & _
+      " " & _
+      IIf(CurrencyCode = "0", "", " and UPPER(c.CurrencyCode) = '" & CurrencyCode & "' ") & _
+      "  " & _
+      " ) * 5000)  TotalAmountC5000 , " & _
+      "  " & _
+      " (select  " & _
       GetIsNullForSQL() & "(sum(c.C2000),0) " & _
       " from Cashier  c where c.BranchCode = u.BranchCode    " & _
       " and C.code = u.code  " & _
       " " & _
       IIf(CurrencyCode = "0", "", " and UPPER(c.CurrencyCode) = '" & CurrencyCode & "' ") & _
       "  " & _
-      " ) * 2000)  TotalAmountC2000 , " & _
+      " )  " & _
+      " NumberC2000 , " & _
       "  " & _
       " ((select  " & _
       GetIsNullForSQL() & "(sum(c.C2000),0) " & _
@@ -532,7 +542,7 @@ Partial Public Class clsReport4
         Finally
             ' Finally also runs on both early Return Nothing paths, so the drop happens on every
             ' exit.
-            DropTableExist("TmpForDenomation", True)
+            DropTableExist(tempTable.TrimStart("#"c), True)
         End Try
 
     End Function
