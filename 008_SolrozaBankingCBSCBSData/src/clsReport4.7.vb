@@ -67,8 +67,10 @@ Partial Public Class clsReport4
             If mHoExtDt > Date.MinValue Then
                 If mHoExtDt = mWorkingDate Then
                     SQL1 = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from Dailytransactions)"
+                    strSql = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount,chequenumber from Dailytransactions where vouchertakenfrom = 1010 )"
                 Else
                     SQL1 = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(mHoExtDt, True) & " )"
+                    strSql = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount,chequenumber from " & GetTrnMonthTableName(mHoExtDt, True) & " where vouchertakenfrom = 1010 )"
                 End If
             Else
                 ' In range mode, one table is picked from where the dates lie. A range that is
@@ -150,7 +152,7 @@ Partial Public Class clsReport4
             sqlFinal.Append(" Left outer join ConstituentBranch cbr On cbr.cbcode = o.sendbankcode and cbr.cbrcode = o.sendbranchcode ")
             sqlFinal.Append(" where O.status = 7 and o.realised=1 ")
 
-            sqlIcc.Append(" select b.obcadvglac acno,ac.name,o.recbranch rembranchcode, case when o.recbank=999998  then BM.Name else cbr.name end remitBranchNm, 0 advicenumber,")
+            sqlIcc.Append(" select b.selfbradvglac acno,ac.name,o.recbranch rembranchcode, case when o.recbank=999998  then BM.Name else cbr.name end remitBranchNm, 0 advicenumber,")
             sqlIcc.Append(" o.iccdate advicedate,0 as schedulenumber,o.pay favouring,3 crdr," & GetIsNullForSQL() & "(ir.creditamount,o.creditamount) amount,'' InstrumentAlpha ,o.iccnumber InstrumentNumber,	0 protectionnumber,o.realisedate trndate,0 ScheduleCode,'' ScheduleAlhaCode,'' ScheduleDescr,'' ORGRESP  ")
             sqlIcc.Append(" from  icc O inner join billscontrol b on o.icctype = b.code inner join accounts ac on b.selfbradvglac = ac.acno  left outer join branchmaster bm on o.recbranch = bm.code ")
             sqlIcc.Append(" left outer join iccreceive ir on ir.iccno =o.iccnumber and ir.billyear =o.iccyear and ir.billtype  =o.icctype and ir.branchcode = o.branchcode ")
@@ -215,6 +217,7 @@ Partial Public Class clsReport4
                 sql.Append(" and a.acno = " & GLAcNo)
                 sqlTenderU.Append(" and a.acno = " & GLAcNo)
                 sqlFinal.Append(" and ac.acno = " & GLAcNo)
+                sqlIcc.Append(" and ac.acno = " & GLAcNo)
 
                 If mHoExtDt > Date.MinValue Then
                     If mHoExtDt = mWorkingDate Then
