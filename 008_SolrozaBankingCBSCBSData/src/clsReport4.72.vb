@@ -104,13 +104,13 @@ Partial Public Class clsReport4
                     mSQLStr = mSQLStr & " and t.code in (" & ToCodeList(strSelection) & ") "
                     ' Accounts with a zero opening balance are dropped only in the working-date
                     ' branch.
-                    mSQLStr = mSQLStr & " and isnull(openingbalance,0) <> 0  ) a where balance <> 0"
+                    mSQLStr = mSQLStr & CurrencySelectionCriteria & " and isnull(openingbalance,0) <> 0  ) a where balance <> 0"
 
                 Else
                     mSQLStr = "Select Code,Accountname,Balance,A.AcNo,Rate,Alphacode,Rate*Balance as Product,Rate as RateDisp," & _
                                     "OldActype=(select min(substring(iam1.OldAcno,1,charindex('-',iam1.OldAcno) - 1)) from accountmapping iam1 " & _
                     "where iam1.OldAcno=(select MIN(iam2.OldAcno) from accountmapping iam2, accounts a2 where a2.Actype=a.code and iam2.Acno=a2.acno)),AcOrder from " & _
-                                   "(select Code,Accountname,  isnull((select top 1 openingbalance from balances where trndate >'" & mStartDate.ToString("dd-MMM-yyyy") & "' and acno = a.acno order by trndate),a.openingbalance) as Balance , " & _
+                                   "(select Code,Accountname,  isnull((select top 1 openingbalance from balances where trndate >'" & mStartDate.ToString("dd-MMM-yyyy", System.Globalization.CultureInfo.InvariantCulture) & "' and acno = a.acno order by trndate),a.openingbalance) as Balance , " & _
                                     " a.AcNo,case when m.interestinddr <> 9 then (select top 1 rate1 from intratemaster where ratetype = 2 and acno = a.acno " & _
                                     " and startingdate <='" & GetDateStringForSQL(mStartDate, False) & "'  and endingdate >='" & GetDateStringForSQL(mStartDate, False) & "' order by startingdate )" & _
                                     " else 0 end as Rate, " & _
@@ -122,7 +122,7 @@ Partial Public Class clsReport4
                         mSQLStr = mSQLStr & " and isnull(isborrowertype,0) = 0 and isnull(borroweractype,0) <> 0 and isnull(borroweractype,0) <> 990 "
                     End If
                     mSQLStr = mSQLStr & " and t.code in (" & ToCodeList(strSelection) & ") "
-                    mSQLStr = mSQLStr & " ) a where balance <> 0"
+                    mSQLStr = mSQLStr & CurrencySelectionCriteria & " ) a where balance <> 0"
                 End If
 
 
