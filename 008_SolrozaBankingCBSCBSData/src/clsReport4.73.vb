@@ -91,12 +91,10 @@ Partial Public Class clsReport4
 
             tblCust.Columns.Add("CustomerNumber", GetType(String))
             tblSaving = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.Saving)
-            ' Appends a row carrying only the customer number to the saving table. This needs a
-            ' CustomerNumber column in the saving result. The row is also shown in both the main
-            ' report and the saving subreport.
-            row = tblSaving.NewRow
+            ' Appends a row carrying only the customer number to the customer table.
+            row = tblCust.NewRow
             row("CustomerNumber") = CustomerNo
-            tblSaving.Rows.Add(row)
+            tblCust.Rows.Add(row)
 
             ' The main report and the CustGroupBal_Saving subreport are both bound to tblSaving.
             _Report.m_Report.Database.Tables(0).SetDataSource(tblSaving)
@@ -175,6 +173,7 @@ Partial Public Class clsReport4
                 ' ds.Tables(1). Receipts sum credits and payments sum debits.
                 sbSQL.Append("; select currencycode," & tmpIsNull & "(sum(credit),0) Receipt," & tmpIsNull & "(sum(debit),0) payment ")
                 sbSQL.Append(" from cashier  ")
+                If branchCode > 0 Then sbSQL.Append(" where branchcode=" & branchCode)
                 sbSQL.Append(" group by currencycode order by currencycode ")
                 AddToLog("GetValutStatusRep", sbSQL.ToString)
                 ds = OpenDataSet(sbSQL.ToString)
