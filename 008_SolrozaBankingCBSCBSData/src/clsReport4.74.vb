@@ -338,7 +338,7 @@ Partial Public Class clsReport4
 
                 ' The inner join drops accounts that have no loandetails row.
                 strQry = strQry & " from  " & tempTable & "  a inner join loandetails ld on a.acno = ld.acno " _
-                            & " Order by TrnTemdate, ValueTemdate,a.acno "
+                            & " Order by a.acno, TrnTemdate, ValueTemdate "
 
                 dt = OpenDataTable(strQry, "", True)
 
