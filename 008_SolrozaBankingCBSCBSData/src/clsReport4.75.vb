@@ -98,6 +98,10 @@ Partial Public Class clsReport4
                 SqlStr.Append(" where i.status = 9 and  B.code=" & mbranchcode)
                 SqlStr.Append(" and i.FlDate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "' ")
 
+            Else
+                blnData = False
+                GetIndClearingInvalidRecords = Nothing
+                Exit Function
             End If
 
 
@@ -185,6 +189,9 @@ Partial Public Class clsReport4
                                 " And " & GetIsNullForSQL() & "(TLD.AppraisalCharges,0) <> 0 " & _
                                 strWhere
                 End If
+            Else
+                blnData = False
+                Exit Function
             End If
             AddToLog("GetLoanAppraisalChargesReport", SQLStr)
             mds = OpenDataTable(SQLStr, "", True)
