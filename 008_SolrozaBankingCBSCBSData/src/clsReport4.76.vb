@@ -72,10 +72,10 @@ Partial Public Class clsReport4
                 ' False. CDate of Nothing gives 1 January 0001.
                 strSQL.Append(" inner join intratemaster im on LA.acno = im.acno and ratetype=2 and '" & GetDateStringForSQL(CDate(workingDate), False) & "' between startingdate and endingdate ")
                 strSQL.Append(" left outer join accountcodes ac on A.acno = AC.Acno ")
-                strSQL.Append(" left outer join (SELECT b1.Code," & GetIsNullForSQL() & "(b1.descr,b2.descr) as descr FROM purpose b1 left outer join purpose b2 on b1.Code = b2.Code and UPPER(b1.LangId)='" & strLangId & "' where UPPER(b2.LangId)='EN-US') P on AC.purpose = p.Code")
+                strSQL.Append(" left outer join (SELECT b1.Code," & GetIsNullForSQL() & "(b2.descr,b1.descr) as descr FROM purpose b1 left outer join purpose b2 on b1.Code = b2.Code and UPPER(b2.LangId)='" & strLangId & "' where UPPER(b1.LangId)='EN-US') P on AC.purpose = p.Code")
                 ' securitydata and goldbagmaster are comma-joined. Their link conditions sit
                 ' in the WHERE clause below, and without them the rows would multiply.
-                strSQL.Append("  ,securitydata s,goldbagmaster g inner join (SELECT b1.Code," & GetIsNullForSQL() & "(b1.descr,b2.descr) as descr,b1.BullionType FROM BullionTypeMst b1 left outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b1.LangId)='" & strLangId & "' where UPPER(b2.LangId)='EN-US') B on g.itemCode=B.Code  ")
+                strSQL.Append("  ,securitydata s,goldbagmaster g inner join (SELECT b1.Code," & GetIsNullForSQL() & "(b2.descr,b1.descr) as descr,b1.BullionType FROM BullionTypeMst b1 left outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b2.LangId)='" & strLangId & "' where UPPER(b1.LangId)='EN-US') B on g.itemCode=B.Code  ")
                 strSQL.Append(" where la.acno=" & acNo & "  and LA.Status = 0 and LA.Acno = S.acno and s.acno = g.acno ")
                 ' Bags with status 9 are left out. A null status counts as 0 and is kept.
                 strSQL.Append(" and s.securitybasecode=2 and s.fieldnumber=9  and s.serialnumber = g.securityno and " & GetIsNullForSQL() & "(g.status,0) <> 9 ")
@@ -236,7 +236,9 @@ Partial Public Class clsReport4
                 blnData = False
                 Return Nothing
             End If
-            dtGoldSch = dtGoldSchedule
+            If IsNothing(dtGoldSch) = False Then
+                dtGoldSch.Merge(dtGoldSchedule)
+            End If
             ' Column names of the built table must match the field names in the report file,
             ' or the fields print empty.
             objCall.m_Report.Database.Tables(0).SetDataSource(dtGoldSchedule)
