@@ -16,6 +16,7 @@ Partial Public Class clsReport4
         Dim mRptCls As clsCallReport = New clsCallReport
         Dim StrSql As New System.Text.StringBuilder
         Dim mMonthName As String
+        Dim mOccNoExpr As String
         Try
             ' If the report file cannot be loaded, this returns Nothing and blnData keeps its
             ' incoming value.
@@ -29,6 +30,11 @@ Partial Public Class clsReport4
                 mMonthName = "Dailytransactions"
             Else
                 mMonthName = GetTrnMonthTableName(mFromDt, True)
+            End If
+            If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
+                mOccNoExpr = "substr(particulars,instr(particulars,'OCC No')+7,7)"
+            Else
+                mOccNoExpr = "substring(particulars,CHARINDEX('OCC No',particulars)+7,7)"
             End If
             ' When the range starts before the working date and ends on it, today's rows are still
             ' in dailytransactions. These two selects are put ahead of the month-table part and
@@ -53,7 +59,7 @@ Partial Public Class clsReport4
                 ' An OCC row matches on account, realise date and amount, plus the 7 characters
                 ' that start 7 after "OCC No" in particulars. With "OCC No:1234567", the 7 skips
                 ' the 6 letters of "OCC No" and one separator, so it reads "1234567".
-                StrSql.Append(" from accounts a,dailytransactions D inner join occ O on D.acno = O.acno and D.trndate = O.realiseDate and D.amount = O.OccAmount and substring(particulars,CHARINDEX('OCC No',particulars)+7,7) = O.OccNo ")
+                StrSql.Append(" from accounts a,dailytransactions D inner join occ O on D.acno = O.acno and D.trndate = O.realiseDate and D.amount = O.OccAmount and " & mOccNoExpr & " = O.OccNo ")
                 StrSql.Append(" where d.acno = a.acno and D.status=0 and D.authorised=1 and D.Crdr < 4 and D.type not in (15,21) ")
                 StrSql.Append(" and D.acno=" & fromGLAcNo & " and D.vouchertype= 106 ")
                 StrSql.Append(" and d.trndate between '" & GetDateStringForSQL(mFromDt, False) & "' and '" & GetDateStringForSQL(mToDt, False) & "' and d.transactioncode= " & mBranchCode)
@@ -69,7 +75,7 @@ Partial Public Class clsReport4
             StrSql.Append(" and d.trndate between '" & GetDateStringForSQL(mFromDt, False) & "' and '" & GetDateStringForSQL(mToDt, False) & "' and d.transactioncode= " & mBranchCode)
             StrSql.Append(" union all ")
             StrSql.Append(" select D.acno,D.amount,trndate,O.Commission,O.Sendcommission,O.PartyRemark,O.Remark  ,Crdr,O.OccNo ,a.name," & IIf(pForHDFC, 1, 0) & " as FORHDFC,d.particulars ,o.postage")
-            StrSql.Append(" from accounts a, " & mMonthName & " D inner join occ O on D.acno = O.acno and D.trndate = O.realiseDate  and D.amount = O.OccAmount and substring(particulars,CHARINDEX('OCC No',particulars)+7,7) = O.OccNo ")
+            StrSql.Append(" from accounts a, " & mMonthName & " D inner join occ O on D.acno = O.acno and D.trndate = O.realiseDate  and D.amount = O.OccAmount and " & mOccNoExpr & " = O.OccNo ")
             StrSql.Append(" where d.acno = a.acno and  D.status=0 and D.authorised=1 and D.Crdr < 4 and D.type not in (15,21) ")
             StrSql.Append(" and D.acno=" & fromGLAcNo & " and D.vouchertype= 106 ")
             StrSql.Append(" and d.trndate between '" & GetDateStringForSQL(mFromDt, False) & "' and '" & GetDateStringForSQL(mToDt, False) & "' and d.transactioncode= " & mBranchCode)
@@ -211,6 +217,8 @@ Partial Public Class clsReport4
             ' An empty result returns Nothing with blnData False, before any report text is set.
             If mTable.Rows.Count = 0 Then
                 blnData = False
+                mRptCls.m_Report.Close()
+                mRptCls.m_Report.Dispose()
                 Return Nothing
             End If
 
