@@ -16,6 +16,8 @@ Partial Public Class clsReport4
         Dim mTmpTbl As DataTable
         Dim m_tableName As String = ""
         Dim strCrDr As String = ""
+        Dim strInOutView As String = "InOutWardView" & terminalid
+        Dim strInOutTbl As String = "tmpInOutWardTbl" & terminalid
         Try
             ' Type enters as 1 for inward and anything else for outward, and from here on holds
             ' the crdr code (5 or 2) used in every filter below.
@@ -28,16 +30,16 @@ Partial Public Class clsReport4
             End If
             ' A range within one calendar month is read directly from its month table, so only
             ' ranges spanning months need the temporary view and table.
-            If FromDate.Month = ToDate.Month AndAlso FromDate.Year = ToDate.Year Then
-                m_tableName = GetTrnMonthTableName(FromDate, True)
-            ElseIf FromDate = mWorkingDate AndAlso ToDate = mWorkingDate Then
+            If FromDate = mWorkingDate AndAlso ToDate = mWorkingDate Then
                 m_tableName = "DailyTransactions"
+            ElseIf FromDate.Month = ToDate.Month AndAlso FromDate.Year = ToDate.Year Then
+                m_tableName = GetTrnMonthTableName(FromDate, True)
             Else
                 ' Leftovers from an earlier run are dropped first so the CREATE statements below
                 ' do not fail; errors are ignored because the objects may not exist.
                 Try
-                    DropTableExist("tmpInOutWardTbl", True)
-                    DropView("InOutWardView", True)
+                    DropTableExist(strInOutTbl, True)
+                    DropView(strInOutView, True)
                 Catch ex As Exception
                 End Try
                 Dim SQLQuery As String = ""
@@ -72,18 +74,18 @@ Partial Public Class clsReport4
                 ' Every month block ends with " union ", so cutting the last six characters
                 ' removes the final "union " and leaves a complete query.
                 SQLQuery = stbSQL.ToString.Substring(0, stbSQL.ToString.Length - 6)
-                ExecuteQuery("Create View InOutWardView as " & SQLQuery, True, 180)
+                ExecuteQuery("Create View " & strInOutView & " as " & SQLQuery, True, 180)
                 ' The view is copied into a real table; Oracle uses CREATE TABLE AS, while SQL
                 ' Server uses SELECT INTO and then gets indexes on the columns the main query
                 ' filters on.
                 Select Case DBType
                     Case DataBaseTypeEnum.Oracle
-                        ExecuteQuery("Create table tmpInOutWardTbl as select * from InOutWardView ", True, 180)
+                        ExecuteQuery("Create table " & strInOutTbl & " as select * from " & strInOutView & " ", True, 180)
                     Case DataBaseTypeEnum.SqlServer
-                        ExecuteQuery("Select * into tmpInOutWardTbl  from InOutWardView ", True, 180)
-                        ExecuteQuery(" create index ix_tmpInOutWardTbl_trndate on tmpInOutWardTbl (trndate);create index ix_tmpInOutWardTbl_Acno on tmpInOutWardTbl (Acno);create index ix_tmpInOutWardTbl_type on tmpInOutWardTbl (Type,status); ", True, 180)
+                        ExecuteQuery("Select * into " & strInOutTbl & "  from " & strInOutView & " ", True, 180)
+                        ExecuteQuery(" create index ix_tmpInOutWardTbl_trndate on " & strInOutTbl & " (trndate);create index ix_tmpInOutWardTbl_Acno on " & strInOutTbl & " (Acno);create index ix_tmpInOutWardTbl_type on " & strInOutTbl & " (Type,status); ", True, 180)
                 End Select
-                m_tableName = "tmpInOutWardTbl"
+                m_tableName = strInOutTbl
                 stbSQL = Nothing
             End If
             ' When the range runs up to the working date, that day's entries come from
@@ -153,8 +155,8 @@ Partial Public Class clsReport4
             ' Runs on every exit, including paths that used a single table and created nothing, so
             ' drop errors are swallowed.
             Try
-                DropView("InOutWardView", True)
-                DropTableExist("tmpInOutWardTbl", True)
+                DropView(strInOutView, True)
+                DropTableExist(strInOutTbl, True)
             Catch ex As Exception
             End Try
             m_StrQuery = Nothing
@@ -309,9 +311,11 @@ Partial Public Class clsReport4
                 CType(objCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtBranchName"), TextObject).Text = "Name of Branch : " & mbranchName
                 CType(objCallReport.m_Report.ReportDefinition.ReportObjects.Item("txtSysdate"), TextObject).Text = "System Date : " & mworkingdate & " Time : " & TimeOfDay.ToString("HH:mm")
 
+                blnData = True
+                Return objCallReport.m_Report
             End If
-            blnData = True
-            Return objCallReport.m_Report
+            blnData = False
+            Return Nothing
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetNPABalanceReport", g_modName, True)
         End Try
