@@ -32,7 +32,10 @@ Partial Public Class clsReport4
         Try
 
             '## Get Common Report Details
-            If Not mobjReport.GetReport(244, EnumClass.RptFileTypeEnum.MDB, True) Then GoTo Exitproc
+            If Not mobjReport.GetReport(244, EnumClass.RptFileTypeEnum.MDB, True) Then
+                blnData = False
+                Return Nothing
+            End If
 
             '## Select Records from DataBase
             mstrSQL = " Select b.AlphaCode Type,a.acno as acn,c.Name,c.ledger, " & _
@@ -116,7 +119,7 @@ Partial Public Class clsReport4
                 Catch ex As Exception
                 End Try
             End With
-' A failed GetReport also jumps here, so blnData is True and the report object is returned as it
+' Reaching here, blnData is True and the report object is returned as it
 ' stands.
 Exitproc:
             blnData = True
@@ -171,7 +174,9 @@ Exitproc:
                                "(select sum(amount) from  MonthlyTrnView m1 where m1.acno=m.acno and m1.depositnumber=m.DepositNumber and m1.auto>0 and  (m1.particulars like '%Int Rev to PL%' or m1.particulars like '%Reversal of Excess Interest%') and m1.CrDr>4 and (m1.status=0 or m1.status is null) and m1.authorised=1  and m1.trndate between  '" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "' and '" & mvarEnDate.ToString(SQLDATEFORMAT(False)) & "' and  m1.vouchertype <> 75) as ExcessIntDebit " & _
                                " into " & tmpExcemption & " from MonthlyTrnView m, Accounts A, AccountType at ")
                 Else
-                    sqlstrTmp.Append(" Create Table " & tmpExcemption & " as select m.acno,m.depositnumber,SUM(m.amount) as amount from MonthlyTrnView m, Accounts A, AccountType at ")
+                    sqlstrTmp.Append(" Create Table " & tmpExcemption & " as select m.branchcode,m.acno,m.depositnumber,SUM(m.amount) as amount, " & _
+                               "(select sum(amount) from  MonthlyTrnView m1 where m1.acno=m.acno and m1.depositnumber=m.DepositNumber and m1.auto>0 and  (m1.particulars like '%Int Rev to PL%' or m1.particulars like '%Reversal of Excess Interest%') and m1.CrDr>4 and (m1.status=0 or m1.status is null) and m1.authorised=1  and m1.trndate between  '" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "' and '" & mvarEnDate.ToString(SQLDATEFORMAT(False)) & "' and  m1.vouchertype <> 75) as ExcessIntDebit " & _
+                               " from MonthlyTrnView m, Accounts A, AccountType at ")
                 End If
 
                 ' The same filter is repeated for dailytransactions below. Keep the two identical
@@ -213,7 +218,7 @@ Exitproc:
                            " op.AlphaCode as OPR,sp.AlphaCode as SPR,i.Descr,case d.status when  9 then 'Closed' " & _
                            " when 1 then 'Operative' end StatusDescr " & _
                            " from tdsexemption a left Outer Join incomeTax i on a.IsFifteenHRec = i.Code and i.LangId = 'EN-US',accounts b,users op,users sp  , " & _
-                           " customer c, Depositmaster d left outer join (select m.AcNo,m.Depositnumber,SUM(m.Amount)-SUM(isnull(ExcessIntDebit,0)) as intExemptAmount From " & tmpExcemption & " m" & _
+                           " customer c, Depositmaster d left outer join (select m.AcNo,m.Depositnumber,SUM(m.Amount)-SUM(" & GetIsNullForSQL() & "(ExcessIntDebit,0)) as intExemptAmount From " & tmpExcemption & " m" & _
                            " Group by m.AcNo,m.Depositnumber) m on d.AcNo=m.acno and d.depositnumber=m.depositnumber where (" & GetIsNullForSQL() & "(d.status,0)<>9 or (d.status=9 and d.closingdate>='" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "')) and " & _
                            "a.Auto=(select max(te.auto) from tdsexemption te where te.CustomerNumber=a.CustomerNumber and te.fifteenHRecDate between '" & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "' and d.depositdate < te.fifteenHRecDate And te.Operator = op.Code And te.supervisor = sp.code And " & GetIsNullForSQL() & "(te.status,0) <> 9  and te.isauthorised=1)  and a.customernumber = c.code and a.customernumber = b.customernumber  And a.Operator = op.Code And a.supervisor = sp.code And " & _
                            GetIsNullForSQL() & "(a.status,0) <> 9 and " & GetIsNullForSQL() & "(b.status,0)<>9 and b.acno = d.acno and a.isauthorised=1 "
