@@ -95,6 +95,9 @@ Partial Public Class clsReport4
                 tempWorkingDay = 0
                 ' Days for the first overdue instalment are |day of month - 21| + 1. An
                 ' instalment due on the 5th gives 17, and one due on the 21st gives 1.
+                If IsDBNull(dr!InstDuefirstDate) Then
+                    GoTo Continue_Loop
+                End If
                 countDays_FirstRange = Math.Abs(DatePart(DateInterval.Day, CDate(dr!InstDuefirstDate)) - 21) + 1
                 actualWorkingDays += countDays_FirstRange
                 ' Interest is prorated on a 30-day month and CInt rounds to a whole amount.
