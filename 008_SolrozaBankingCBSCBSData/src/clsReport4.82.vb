@@ -93,6 +93,7 @@ Partial Public Class clsReport4
 
                 dtReport = OpenDataTable(sqlstr.ToString, "", True)
                 If IsNothing(dtReport) OrElse dtReport.Rows.Count = 0 Then
+                    blnData = False
                     Return Nothing
                 End If
 
@@ -347,6 +348,9 @@ Partial Public Class clsReport4
                 Catch ex As Exception
 
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return s2.m_Report
@@ -448,6 +452,9 @@ Partial Public Class clsReport4
                     blnData = True
                     Return s2.m_Report
 
+                Else
+                    blnData = False
+                    Return Nothing
                 End If
 
             End With
