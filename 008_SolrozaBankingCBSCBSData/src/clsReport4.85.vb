@@ -75,7 +75,7 @@ Partial Public Class clsReport4
             mSQLQuery = " select a.acno,a.name,a.openingdate,m.Meetingdate,m.Meetingby,m.remarks,m.nextmeetingdate" & _
                         ",l.TotalLoanAmt, (select sum(drawingpower) from limitaccount where acno =a.acno and status <> 9 group by acno) as OwnLoan " & _
                         " from loandetails l,accounts a left outer join ConsortiumMeetingDtl m on a.acno=m.acno " & _
-                        " where a.status <> 9 and l.acno=a.acno and isnull(l.isconsortium,0)=1 " & _
+                        " where a.status <> 9 and l.acno=a.acno and " & GetIsNullForSQL() & "(l.isconsortium,0)=1 " & _
                         " and M.Meetingdate between '" & GetDateStringForSQL(mStDate, False) & "' and '" & GetDateStringForSQL(mEndDate, False) & "' and a.acno between " & mFromAcno & " and " & mToAcno
 
 
