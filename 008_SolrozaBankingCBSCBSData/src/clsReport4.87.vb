@@ -73,7 +73,7 @@ Partial Public Class clsReport4
                     ' the row in the current UI culture when one exists.
                     strsql += " from profitsharingaccounts pa " & _
                                 " inner join (SELECT a.Code as Code,isnull(b.Descr,a.Descr) AS Descr FROM profitsharingmst a LEFT OUTER JOIN" & _
-                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
+                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId.ToUpper(CultureInfo.InvariantCulture) & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
                                 " on pa.code = pm.code " & _
                                 " inner join accounts ac on pa.acno = ac.acno "
                     If pBranchcode = HOBRANCHCODE Then
@@ -96,7 +96,7 @@ Partial Public Class clsReport4
                         strsql += " and pa.code=" & profitSharingCode
                     End If
                     If percentage > 0 Then
-                        strsql += " and pa.percentage >=" & percentage
+                        strsql += " and pa.percentage >=" & percentage.ToString(CultureInfo.InvariantCulture)
                     End If
 
                     strsql += " order by pa.code "
@@ -168,7 +168,7 @@ Partial Public Class clsReport4
                                 " inner join GLPL G on BS.auto = G.subgroupauto " & _
                                 " inner join profitsharingaccounts ps on G.acno = ps.acno " & _
                                 " inner join (SELECT a.Code as Code,isnull(b.Descr,a.Descr) AS Descr FROM profitsharingmst a LEFT OUTER JOIN" & _
-                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='en-GB' WHERE UPPER(a.LangID)='EN-US') pm" & _
+                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId.ToUpper(CultureInfo.InvariantCulture) & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
                                 " on ps.code = pm.code "
                     ' Head office uses glpl alone. Branches also join branchglpl, so only accounts
                     ' present for that branch appear.
@@ -183,6 +183,9 @@ Partial Public Class clsReport4
                     End If
                     If profitSharingCode > 0 Then
                         strsql += " and ps.code=" & profitSharingCode
+                    End If
+                    If percentage > 0 Then
+                        strsql += " and ps.percentage >=" & percentage.ToString(CultureInfo.InvariantCulture)
                     End If
                     ' Rows must stay ordered by code within each balance sheet type. The loops
                     ' below collapse only consecutive rows with the same code, so unordered rows
