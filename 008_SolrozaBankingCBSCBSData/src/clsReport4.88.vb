@@ -237,6 +237,8 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
                 sqlstr2 = " select a.status,am.clearbalance,a.acno,a.name,a.openingdate,a.closingdate  " _
                          & " from accounts a inner join accountmaster am on a.acno = am.acno  and a.basetype=5 and " & GetIsNullForSQL() & "(am.clearbalance,0) = 0 " & ACCond _
                         & " order by a.closingdate "
+            Else
+                Return Nothing
             End If
             Call AddToLog("GetClosedLoanReport", sqlstr2)
             dtReport = OpenDataTable(sqlstr2, "", True)
@@ -276,7 +278,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             ' counted as zero. For example, 10000 with 2500 withdrawn gives 7500. Rows with status
             ' 9 in any of the three tables are left out.
             sql = "select a.Acno,a.Name,b.DepositNo," & _
-                  "d.Depositamount-isnull(d.partwithdrawal,0) as Balance," & _
+                  "d.Depositamount-" & GetIsNullForSQL() & "(d.partwithdrawal,0) as Balance," & _
                   "GiftCalcDate as GiftDate,GiftGivenDate," & _
                   "case b.Status when 1 then 'Not-Given'  " & _
                   "when 2 then 'Given' else '' end GivenStatus,b.status from accounts a,JPSGiftDetails b,depositmaster d " & _
@@ -362,6 +364,8 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
                            & " inner join accounts a on l.loanacno = a.acno and a.basetype=5 " & ACCond _
                            & " order by l.loanacno "
 
+            Else
+                Return Nothing
             End If
             Call AddToLog("GetChangestoSDABSOFormsReport", sqlstr2)
             dtReport = OpenDataTable(sqlstr2, "", True)
@@ -447,7 +451,7 @@ ByVal mworkingdate As Date, ByVal mbranchcode As Integer, ByVal userid As String
             ' authorised. Reason 1 maps to 'Minor To Major'. Every other value, including null,
             ' shows as 'Excess Withdrawal'.
             sql = "select m.*,a.Name,JPSBalance as Balance,case reason when 1 then 'Minor To Major' else 'Excess Withdrawal' end as Reasondescr,u.alphacode from MHCJPSTOPEL m,accounts a,users u" & _
-                  " where m.jpsacno =a.acno and m.opr=u.code and isnull(m.authorised,0) = 1  and a.status <> 9 and Trndate between '" & GetDateStringForSQL(FrmDate, False) & "'  and '" & GetDateStringForSQL(ToDate, False) & "'"
+                  " where m.jpsacno =a.acno and m.opr=u.code and " & GetIsNullForSQL() & "(m.authorised,0) = 1  and a.status <> 9 and Trndate between '" & GetDateStringForSQL(FrmDate, False) & "'  and '" & GetDateStringForSQL(ToDate, False) & "'"
 
 
             ' The head office branch sees transfers for all branches. Any other branch sees only
