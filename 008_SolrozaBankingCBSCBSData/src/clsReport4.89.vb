@@ -33,7 +33,8 @@ Partial Public Class clsReport4
                        "when  round(d.newsecamount*100/l.limit,0) >= (100-margin)  then 'Excess Security' else '' end as StatusDescr " & _
                        "from DeprApprHistory d,accounts a,(select acno,sum(amount) as Limit,max(margin) as Margin " & _
                        "from limitaccount where status <> 9 and renewaldate >='" & GetDateStringForSQL(mworkingdate, False) & "' group by acno) l " & _
-                       " where l.acno = d.acno And a.acno = l.acno And a.status <> 9 "
+                       " where l.acno = d.acno And a.acno = l.acno And a.status <> 9 " & _
+                       " and a.acno between " & dblstacno & " and " & dblenacno
 
             ' Head office gets every branch; any other branch sees only its own accounts.
             If mbranchcode <> HOBRANCHCODE Then
@@ -62,7 +63,7 @@ Partial Public Class clsReport4
                 Catch ex As Exception
                 End Try
             Else
-                GEtLimitAssetValuation = Nothing : Exit Function
+                blnData = False : GEtLimitAssetValuation = Nothing : Exit Function
             End If
             ' The rows are bound to the first table of the template after the header text is set.
             callrpt.m_Report.Database.Tables(0).SetDataSource(rs)
@@ -99,7 +100,7 @@ Partial Public Class clsReport4
             mSqlStr = " select i.*,a.Branchcode,A.Name,t.Alphacode,t.accountname" & _
                        " from IntNotApplyRec i,accounts a,accounttype t" & _
                         " where i.acno = a.acno and a.status <> 9 " & _
-                        " and a.actype = t.code " & _
+                        " and a.actype = t.code and a.actype between " & mFromActype & " and " & mToAcType & _
                         " and intapplydate between '" & GetDateStringForSQL(FrmDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "' and a.Acno between " & dblstacno & " and " & dblenacno
 
             If mbranchcode <> HOBRANCHCODE Then
