@@ -126,10 +126,10 @@ Partial Public Class clsReport4
                         " (select  sum(StockValue) from limitaccount where  acno = a.acno and " & GetIsNullForSQL() & "(status,0)<>9) as StockValue , " & _
                         " ln.loanmaturitydate as DueDate , " & _
                         " b.ClearBalance as BALANCE,b.NPADate,ln.instalmentAmount as Inst_Amt,p.Overdue as OverDueAmt,0 as AdvanceAmt" & _
-                        ",(isnull(ln.DuePrinciple,0)-isnull(ln.RecPrinciple,0)) as OverduePrin" & _
-                        ",(isnull(ln.DueInterest,0)-isnull(ln.RecInterest,0)) as OverdueInt" & _
-                        ",(isnull(ln.DuePenal,0)-isnull(ln.RecPenal,0)) as OverduePenal" & _
-                        ",(isnull(ln.DueCharges,0)-isnull(ln.RecCharges,0)) as OverdueChg " & _
+                        ",(" & GetIsNullForSQL() & "(ln.DuePrinciple,0)-" & GetIsNullForSQL() & "(ln.RecPrinciple,0)) as OverduePrin" & _
+                        ",(" & GetIsNullForSQL() & "(ln.DueInterest,0)-" & GetIsNullForSQL() & "(ln.RecInterest,0)) as OverdueInt" & _
+                        ",(" & GetIsNullForSQL() & "(ln.DuePenal,0)-" & GetIsNullForSQL() & "(ln.RecPenal,0)) as OverduePenal" & _
+                        ",(" & GetIsNullForSQL() & "(ln.DueCharges,0)-" & GetIsNullForSQL() & "(ln.RecCharges,0)) as OverdueChg " & _
                         " ,C1.ResPhone1,C1.ResPhone2 " & _
                         " from Accounts a ,accountmaster b,accounttype At,iNPAParameter INP," & gbcode & ",IntRateMaster IR  " & _
                         " ,customer c1 " & _
@@ -146,18 +146,18 @@ Partial Public Class clsReport4
 
                 ' For cash-credit accounts, overdue means the renewal date is before the working
                 ' date or the drawing power is less than the absolute balance. Filter 2 needs both
-                ' the opposite tests, and both use strict comparisons.
+                ' the opposite tests, and both include equality.
                 If DBType = 2 Then
                     If mOverdue = 1 Then
-                        cond2 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1 ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
+                        cond2 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        cond2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' and RowNum<=1) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
+                        cond2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 Else
                     If mOverdue = 1 Then
                         cond2 = " and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        cond2 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) > abs(b.ClearBalance))) "
+                        cond2 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 End If
 
