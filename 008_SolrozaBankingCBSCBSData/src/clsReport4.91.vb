@@ -39,19 +39,19 @@ Partial Public Class clsReport4
             End If
 
             ' The # prefix makes this a session-local temporary table on SQL Server.
-            tableName = "#tmpCatgDeposit" & Now.ToString("ddMMyyyyhhMMss")
+            tableName = "#tmpCatgDeposit" & Now.ToString("ddMMyyyyHHmmss")
             ' Closed deposits (status 9) are kept only if they closed inside the period, while
             ' other statuses are kept whatever their closing date. Only deposits opened by the end
             ' date are included.
             strSql = " select d.*,a.name,b.Name as branchname,c.customertype,ctc.Description customerTypeDescr into " & tableName &
                     " from customer c ,accounts a ,depositmaster d,branchmaster b,customertypecontrol ctc" &
                     " where a.acno=d.acno and a.customernumber = c.code and c.customertype= ctc.customertype and c.basetype = ctc.basetype and" &
-                    " c.customertype in (" & BuildSqlInList(customerType) & ") and" &
+                    If(String.IsNullOrEmpty(customerType), "", " c.customertype in (" & BuildSqlInList(customerType) & ") and") &
                     " d.branchcode =b.code and (d.status <> 9 or (d.status = 9 and d.closingdate between '" & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "')) " &
                     " and depositdate<='" & GetDateStringForSQL(mvarEnDate, False) & "' "
 
-            ' Equal bounds select one branch, and otherwise the inclusive range is used.
-            If mBranchCode = toBranchCode Then
+            ' Equal bounds, or a to-branch of 0, select one branch, and otherwise the inclusive range is used.
+            If mBranchCode = toBranchCode OrElse toBranchCode = 0 Then
                 strSql = strSql & " and d.branchcode = " & mBranchCode
             Else
                 strSql = strSql & " and d.branchcode between " & mBranchCode & " and  " & toBranchCode
@@ -212,8 +212,8 @@ Partial Public Class clsReport4
                 str1 = "#tmpexcesscash" & Now.ToString("ddMMhhMMss")
                 str2 = "#tmpexcesscashNew" & Now.ToString("ddMMhhMMss")
             Else
-                str1 = "tmpexcesscash" & Now.ToString("ddMMhhMMss")
-                str2 = "tmpexcesscashNew" & Now.ToString("ddMMhhMMss")
+                str1 = "tmpexcesscash" & Now.ToString("ddMMHHmmss")
+                str2 = "tmpexcesscashNew" & Now.ToString("ddMMHHmmss")
             End If
 
             ' Clears any table left under the same name before SELECT INTO creates it.
@@ -280,7 +280,7 @@ Partial Public Class clsReport4
             ' Abnormal keeps every row where the received amount differs from the installment,
             ' with no ratio test.
             If pAccessInd = 4 Then
-                sbSql.Append(" And ISNULL(DT.RecAmount,0) <> ISNULL(DM.InstallmentAmount,0) ")
+                sbSql.Append(" And " & GetIsNullForSQL() & "(DT.RecAmount,0) <> " & GetIsNullForSQL() & "(DM.InstallmentAmount,0) ")
             End If
 
             sbSql.Append(" order by DM.Agent,DT.TransactionDate,DT.AcNo ")
