@@ -105,16 +105,16 @@ Partial Public Class clsReport4
                         strSql.Append(" and scheme in (" & mAllSelectedAc & ") and interestrate= d.InterestRate) as TTotalAcno ")
                         strSql.Append(" from depositmaster d ")
                         strSql.Append(" left outer join ")
-                        strSql.Append(" (select Acno," + GetIsNullForSQL() + "(sum(Amount),0) as TrnAmt ")
+                        strSql.Append(" (select Acno, sum(TrnAmt) as TrnAmt from (select Acno," + GetIsNullForSQL() + "(sum(Amount),0) as TrnAmt ")
                         strSql.Append(" from monthlytransactions ")
                         ' Only monthly-table rows after crtDate are subtracted, but every matching
                         ' row in dailytransactions is subtracted.
                         strSql.Append(" where crdr <4 and trndate >'" & GetDateStringForSQL(crtDate, False) & "'")
                         strSql.Append(" and actype in (" & mAllSelectedAc & ") and status = 0 and type <26 and authorised = 1  group by acno  ")
                         strSql.Append(" union all select Acno," + GetIsNullForSQL() + "(sum(Amount),0) as TrnAmt from dailytransactions  where(crdr < 4)")
-                        strSql.Append(" and actype in (" & mAllSelectedAc & ") and status = 0 and type <26 and authorised = 1 group by acno )  l ")
+                        strSql.Append(" and actype in (" & mAllSelectedAc & ") and status = 0 and type <26 and authorised = 1 group by acno ) u group by acno )  l ")
                         strSql.Append(" on d.acno =l.acno ")
-                        strSql.Append(" where scheme in (" & mAllSelectedAc & " )  and (status <> 9  or (" + GetIsNullForSQL() + "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(crtDate, False) & "')) ) ")
+                        strSql.Append(" where scheme in (" & mAllSelectedAc & " )  and (" + GetIsNullForSQL() + "(status,0) <> 9  or (" + GetIsNullForSQL() + "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(crtDate, False) & "')) ) ")
                         strSql.Append(" and depositamount > 0  and depositdate <='" & GetDateStringForSQL(crtDate, False) & "' ")
                         If mbranchcode <> HOBRANCHCODE Then
                             strSql.Append(" and d.branchcode = " & mbranchcode)
