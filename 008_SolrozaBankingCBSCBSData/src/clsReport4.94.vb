@@ -136,18 +136,18 @@ Partial Public Class clsReport4
                     mstrSQL = " update " & TempTable & _
                             "  set PastSixMonth = (select abs( sum(NVL((select  c.notrate * closingbalance" & _
                             " from balances b where b.acno=m.acno and b.trndate='" & GetDateStringForSQL(EndDate, False) & "'" & _
-                            " and b.branchcode=" & mBranchCode & ")," & " NVL((select c.notrate * openingbalance" & _
+                            " and b.branchcode=" & TempTable & ".branchcode)," & " NVL((select c.notrate * openingbalance" & _
                             " from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno  " & _
                             " and b1.branchcode = b.branchcode and trndate >'" & GetDateStringForSQL(EndDate, False) & "') " & _
-                            " and b.branchcode=" & mBranchCode & " and b.acno = m.acno), " & _
+                            " and b.branchcode=" & TempTable & ".branchcode and b.acno = m.acno), " & _
                              "  c.notrate * NVL(a.openingbalance,0))))) -  abs( sum(NVL((select  c.notrate *  openingbalance" & _
                             " from balances b where b.acno=m.acno and b.trndate='" & GetDateStringForSQL(StartDate, False) & "'" & _
-                            " and b.branchcode=" & mBranchCode & ")," & " NVL((select  c.notrate * openingbalance" & _
+                            " and b.branchcode=" & TempTable & ".branchcode)," & " NVL((select  c.notrate * openingbalance" & _
                             " from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno  and b1.branchcode = b.branchcode" & _
                             " and trndate >'" & GetDateStringForSQL(StartDate, False) & "') " & _
-                            " and b.branchcode=" & mBranchCode & " and b.acno = m.acno ), " & _
+                            " and b.branchcode=" & TempTable & ".branchcode and b.acno = m.acno ), " & _
                             "  c.notrate * NVL(a.openingbalance,0))))) as openingbalance " & _
-                            " from budgetaccounts m,branchglpl a ,CURRENCY C ,ACCOUNTS S  where m.acno=a.acno  AND m.acno=s.acno and s.currencycode=c.code  and " & TempTable & ".budgetid = m.budgetid  group by m.budgetid) "
+                            " from budgetaccounts m,branchglpl a ,CURRENCY C ,ACCOUNTS S  where m.acno=a.acno and a.branchcode=" & TempTable & ".branchcode AND m.acno=s.acno and s.currencycode=c.code  and " & TempTable & ".budgetid = m.budgetid  group by m.budgetid) "
 
                     Call ExecuteQuery(mstrSQL, True, 180)
 
@@ -176,18 +176,18 @@ Partial Public Class clsReport4
                     mstrSQL = "  update " & TempTable & _
                             "  set PastSixMonth = (select abs( sum(isnull((select  c.notrate * closingbalance" & _
                             " from balances b where b.acno=m.acno and b.trndate='" & GetDateStringForSQL(EndDate, False) & "'" & _
-                            " and b.branchcode=" & mBranchCode & ")," & " isnull((select c.notrate * openingbalance" & _
+                            " and b.branchcode=" & TempTable & ".branchcode)," & " isnull((select c.notrate * openingbalance" & _
                             " from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno  " & _
                             " and b1.branchcode = b.branchcode and trndate >'" & GetDateStringForSQL(EndDate, False) & "') " & _
-                            " and b.branchcode=" & mBranchCode & " and b.acno = m.acno), " & _
+                            " and b.branchcode=" & TempTable & ".branchcode and b.acno = m.acno), " & _
                              "  c.notrate * isnull(a.openingbalance,0))))) -  abs( sum(isnull((select  c.notrate *  openingbalance" & _
                             " from balances b where b.acno=m.acno and b.trndate='" & GetDateStringForSQL(StartDate, False) & "'" & _
-                            " and b.branchcode=" & mBranchCode & ")," & " isnull((select  c.notrate * openingbalance" & _
+                            " and b.branchcode=" & TempTable & ".branchcode)," & " isnull((select  c.notrate * openingbalance" & _
                             " from balances b where b.trndate = (Select min(TrnDate) From Balances b1 where b1.acno = b.acno  and b1.branchcode = b.branchcode" & _
                             " and trndate >'" & GetDateStringForSQL(StartDate, False) & "') " & _
-                            " and b.branchcode=" & mBranchCode & " and b.acno = m.acno ), " & _
+                            " and b.branchcode=" & TempTable & ".branchcode and b.acno = m.acno ), " & _
                             "  c.notrate * isnull(a.openingbalance,0))))) as openingbalance " & _
-                            " from budgetaccounts m,branchglpl a ,CURRENCY C ,ACCOUNTS S where m.acno=a.acno  AND m.acno=s.acno and s.currencycode=c.code  and " & TempTable & ".budgetid = m.budgetid  group by m.budgetid) "
+                            " from budgetaccounts m,branchglpl a ,CURRENCY C ,ACCOUNTS S where m.acno=a.acno and a.branchcode=" & TempTable & ".branchcode AND m.acno=s.acno and s.currencycode=c.code  and " & TempTable & ".budgetid = m.budgetid  group by m.budgetid) "
 
                     Call ExecuteQuery(mstrSQL, True, 180)
 
@@ -202,6 +202,7 @@ Partial Public Class clsReport4
 
             ' An empty result leaves blndata False and returns Nothing instead of a report.
             If dt.Rows.Count = 0 Then
+                If clsBal.m_Report IsNot Nothing Then clsBal.m_Report.Close()
                 blndata = False
                 Return Nothing
             End If
