@@ -56,7 +56,7 @@ Partial Public Class clsReport4
                         If FromDate = mworkingdate And ToDate = FromDate Then
                             trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from Dailytransactions)"
                         ElseIf FromDate.Month = ToDate.Month And FromDate.Year = ToDate.Year And ToDate <> mworkingdate Then
-                            trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(FromDate, True) & " )"
+                            trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(FromDate, True) & " where trndate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "')"
                         ElseIf FromDate <> ToDate And ToDate <> mworkingdate Then
                             trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from monthlytrnview where trndate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "')"
                         Else
@@ -89,7 +89,7 @@ Partial Public Class clsReport4
                         If FromDate = mworkingdate And ToDate = FromDate Then
                             trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from Dailytransactions)"
                         ElseIf FromDate.Month = ToDate.Month And FromDate.Year = ToDate.Year And ToDate <> mworkingdate Then
-                            trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(FromDate, True) & " )"
+                            trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from " & GetTrnMonthTableName(FromDate, True) & " where trndate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "')"
                         ElseIf FromDate <> ToDate And ToDate <> mworkingdate Then
                             trnTable = "(select auto,TrnDate,BranchCode,Status,Authorised,Acno,CrDr,Amount from monthlytrnview where trndate between '" & GetDateStringForSQL(FromDate, False) & "' and '" & GetDateStringForSQL(ToDate, False) & "')"
                         Else
@@ -104,13 +104,24 @@ Partial Public Class clsReport4
                         ' TOP 1 without ORDER BY takes one matching row. isnull gives 0 when
                         ' the account has no transaction.
                         SQL = " select a.*,isnull((select top 1 amount from " & trnamounttabele & " where acno= a.acno),0) FirstTrnamount from " & AccountOpenTable & " a  order by acno "
+                    Case Else
+                        blnData = False
+                        Exit Function
                 End Select
 
+            Else
+                blnData = False
+                Exit Function
             End If
 
             AddToLog("GetAcOpenedWithFirstTransactionAmount", SQL)
 
             dtr = OpenDataTable(SQL, "", True)
+
+            If Me.DBType = DataBaseTypeEnum.Oracle Then
+                DropTableExist(AccountOpenTable, True)
+                DropTableExist(trnamounttabele, True)
+            End If
 
             If dtr.Rows.Count = 0 Then
                 blnData = False
@@ -203,7 +214,7 @@ Partial Public Class clsReport4
                     sqlCmd.Append(" select @total=sum(totalids)  from " & tmpRiskCategory & " ")
                     ' With totals 1, 1 and 1, each row gets 100/3, stored as 33.33 by
                     ' numeric(10,2).
-                    sqlCmd.Append(" update " & tmpRiskCategory & "  set percentage = totalids *100 /@total ")
+                    sqlCmd.Append(" update " & tmpRiskCategory & "  set percentage = totalids *100 /@total where @total <> 0 ")
                     sqlCmd.Append(" select * from " & tmpRiskCategory)
                     sqlCmd.Append(" end ")
 
