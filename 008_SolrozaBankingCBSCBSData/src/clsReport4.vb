@@ -70,7 +70,7 @@ Partial Public Class clsReport4
             mAccType = objRemitParameters.GetValidChqPeriod()
             tmptitle = " Starting from " & mvrStIssueDate.ToString("dd/MM/yyyy") & " to " & mvrEndIssueDate.ToString("dd/MM/yyyy")
             f_strSQLstr = " select description as RemitAcNm from remitparameters where accountcode in (" & AccountCodeList & ")"
-            AddToLog("GetPayOrderReg", strSQLstr)
+            AddToLog("GetPayOrderReg", f_strSQLstr)
             tdt = OpenDataTable(f_strSQLstr, "", True)
             If tdt.Rows.Count <= 0 Then
                 blnData = False
@@ -242,7 +242,7 @@ Partial Public Class clsReport4
                               & " p.commission," & GetIsNullForSQL() & "(case when " & GetIsNullForSQL() & "(p.status,0) in (0,2) then (select alphacode from users u where p.operator =u.code )  else (select alphacode from users u where p.paidoperator =u.code ) end,'') opr, " _
                               & GetIsNullForSQL() & "((select alphacode from users u1 where p.supervisor=u1.code),'') sup, " _
                              & " P.status   ,P.commission as Chrages, p.duplicatealpha as dupalpha,p.duplicateinstno as DupInstNo,' ' as Remark,p.duplicatedate,p.crdr,0 as BatchAuto " _
-                              & " from payordertransactions p where " & strsrt
+                              & " from payordertransactions p where " & strsrt & " and p.acno in (" & AccountCodeList & ") " & t_strSQLstr
                     End Select
                     strSQLstr = strSQLstr & " order by IssueDt" & IIf(mstrPayType = 2, ",Instrumentnumber", "")
                     AddToLog("GetPayOrderReg", strSQLstr)
@@ -273,9 +273,11 @@ Partial Public Class clsReport4
                         End Try
 
                     End If
+                    blnData = True
+                    GetPayOrderReg = objReport.m_Report
+                Else
+                    blnData = False
                 End If
-                blnData = True
-                GetPayOrderReg = objReport.m_Report
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetPayOrderReg", g_modName, True)
