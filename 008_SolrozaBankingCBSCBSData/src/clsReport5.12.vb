@@ -268,7 +268,7 @@ Partial Public Class clsReport5
                      " and f.branchcode = g.branchcode " & _
                      " and f.dupinstrumentalpha = g.instrumentalpha " & _
                      " and f.dupinstrumentnumber = g.instrumentnumber " & _
-                     " and g.trndate = g.trndate and f.subtrcode = g.ddbc " & _
+                     " and f.trndate = g.instrumentdate and f.subtrcode = g.ddbc " & _
                      " And g.Operator =u.Code " & _
                      " And g.Supervisor =u1.Code and f.dupinstrumentstatus=1 and g.isduplicateauthorised =1 " & _
                      " and f.subtrcode ='DD' and f.printstatus =1 and a.vouchertype =" & VoucherTypesEnum.Remittance & _
