@@ -270,12 +270,12 @@ Partial Public Class clsReport5
                     ' with a non-null payment date and a transaction status of 0 or null are
                     ' listed. In this monthly part, operator and supervisor come from the order's
                     ' paid operator and paid supervisor.
-                    If (CDate(mvarStDate) < mWorkingDate) Then
+                    If (CDate(mvarStDate) <= mWorkingDate) Then
                         stSql.Length = 0
                         stSql.Append(strBasequery & _
                         " from payordertransactions po,monthlytransactions dt,transactiontype trn,users opr,users spr, " & _
                         " trnremitdetails b" & _
-                        " Where po.Auto = dt.Auto And po.TrnDate = dt.TrnDate And po.acno = dt.acno  and dt.type = trn.code and po.paidoperator = opr.code" & _
+                        " Where po.branchcode = dt.branchcode And po.Auto = dt.Auto And po.TrnDate = dt.TrnDate And po.acno = dt.acno  and dt.type = trn.code and po.paidoperator = opr.code" & _
                         " and po.paidsupervisor = spr.code  and po.auto = b.auto and po.trndate =b.trndate" & _
                         " and po.branchcode = b.branchcode  and po.acno = b.acno and b.subtrcode ='BC' " & _
                         " and po.paymentdate" & _
@@ -286,9 +286,9 @@ Partial Public Class clsReport5
                     End If
                     
 
-                    ' The join test here is start <> working date, where 41–43 use start < working
-                    ' date.
-                    If (CDate(mvarStDate) <> mWorkingDate) And CDate(mvarEnDate) = mWorkingDate Then
+                    ' The join is added when both the monthly part and the daily part below are
+                    ' emitted.
+                    If (CDate(mvarStDate) <= mWorkingDate) And ((CDate(mvarStDate) = mWorkingDate) Or CDate(mvarEnDate) = mWorkingDate) Then
                         stSql.Append(" Union All ")
                     End If
                     ' The daily part is read when either end of the period equals the working
@@ -297,7 +297,7 @@ Partial Public Class clsReport5
                         stSql.Append(strBasequery & _
                         " from payordertransactions po,dailytransactions dt,transactiontype trn,users opr,users spr, " & _
                         " trnremitdetails b " & _
-                        " Where po.Auto = dt.Auto And po.TrnDate = dt.TrnDate And po.acno = dt.acno  and dt.type = trn.code" & _
+                        " Where po.branchcode = dt.branchcode And po.Auto = dt.Auto And po.TrnDate = dt.TrnDate And po.acno = dt.acno  and dt.type = trn.code" & _
                         " and dt.operator = opr.code and dt.supervisor = spr.code " & _
                         " and po.auto = b.auto and po.trndate =b.trndate and po.branchcode = b.branchcode  and po.acno = b.acno and b.subtrcode ='BC' " & _
                         " and po.paymentdate" & _
