@@ -76,7 +76,7 @@ Partial Public Class clsReport5
                                 sCheck = "  and f.subtrcode ='MT' and f.dupinstrumentstatus=1 "
                             Case 53
                                 mStrReportTitle = "Mail Transfer Paid Scroll between period : " & CDate(mvarStDate).ToString("dd/MM/yyyy") & " To " & CDate(mvarEnDate).ToString("dd/MM/yyyy")
-                                sCheck = " and f.subtrcode ='MT' and f.instrumentstatus is null  and a.vouchertype =4"
+                                sCheck = " and f.subtrcode ='MT' and f.instrumentstatus =1  and a.vouchertype =4"
                         End Select
                         ' A non head-office branch always sees only its own branch, and the
                         ' start and end branch codes are ignored.
@@ -118,7 +118,7 @@ Partial Public Class clsReport5
                         ' Current-day data from dailytransactions is added only when the
                         ' period ends on the working date.
                         If CDate(mvarEnDate) = mWorkingDate Then
-                            SQLQuery.Append(sScroll & " from dailytransactions a, branchmaster c, accounts d, accounttype e, trnremitdetails f, users u, users u1, transactiontype g " & " Where a.Auto = f.Auto And  Upper(d.CurrencyCode) = Upper(e.CurrencyCode) and e.code = d.actype and " & "Upper(e.currencycode) = Upper(d.currencycode) and  Upper(e.currencycode) = Upper(d.currencycode) and d.acno = f.acno and a.BranchCode = f.BranchCode and " & "a.acno = f.acno And a.TrnDate = f.TrnDate and f.rembranchcode  = c.code  " & " and a.type = g.code and a.operator = u.code and a.supervisor = u1.code and a.crdr>=4 and  " & GetIsNullForSQL() & "(a.status,0) =0 and a.authorised =1  and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & sCheck & sBranch & sAcnoCheck & sAmountCheck)
+                            SQLQuery.Append(sScroll & " from dailytransactions a, branchmaster c, accounts d, accounttype e, trnremitdetails f, users u, users u1, transactiontype g " & " Where a.Auto = f.Auto And  Upper(d.CurrencyCode) = Upper(e.CurrencyCode) and e.code = d.actype and " & "Upper(e.currencycode) = Upper(d.currencycode) and  Upper(e.currencycode) = Upper(d.currencycode) and d.acno = f.acno and a.BranchCode = f.BranchCode and " & "a.acno = f.acno And a.TrnDate = f.TrnDate and f.rembranchcode  = c.code  " & " and a.type = g.code and a.operator = u.code and a.supervisor = u1.code and a.crdr<=4 and  " & GetIsNullForSQL() & "(a.status,0) =0 and a.authorised =1  and a.TrnDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' " & sCheck & sBranch & sAcnoCheck & sAmountCheck)
 
                         End If
                         ' The ORDER BY sorts the whole union, so it must use the aliases
