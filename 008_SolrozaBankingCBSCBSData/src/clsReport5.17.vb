@@ -87,7 +87,7 @@ Partial Public Class clsReport5
 
 
                 Case 67
-                    strWhere = strWhere & " and iccindicator = 1 and a.realisedate between '" & GetDateStringForSQL(CDate(varStrDate), False) & "' and '" & GetDateStringForSQL(CDate(varEndDate), False) & "'"
+                    strWhere = strWhere & " and a.realisedate between '" & GetDateStringForSQL(CDate(varStrDate), False) & "' and '" & GetDateStringForSQL(CDate(varEndDate), False) & "'"
                     If objCallReport.GetReport(218, RptFileTypeEnum.rpt, True) = False Then
                         Return Nothing
                     End If
@@ -192,6 +192,8 @@ Partial Public Class clsReport5
             ' = False.
             If dtList.Rows.Count <= 0 Then
                 blndata = False
+                objCallReport.m_Report.Close()
+                objCallReport.m_Report.Dispose()
                 Return Nothing
             End If
 
