@@ -98,7 +98,7 @@ Partial Public Class clsReport5
                 ' The column list must line up one-to-one with the first Oracle select, or the
                 ' Union All fails.
                 RsSql.Append(" Union All " &
-                    "select u.TellerglAcno," &
+                    "select (select TellerGLAcNo from CashierAccounts where CashierId=a.operator and Currencycode=a.currencycode) as TellerglAcno," &
                     "a.acno,a.crdr,ac.name,ac.CurrencyCode,a.Auto as TrnID ," &
                     " a.BranchCode,a.particulars,a.Amount,'' as Email,a.operator as TellerNo," &
                     " u.Alphacode as useralpha,(select name from accounts where acno= " & dblAcno & ") as TellerGLName," &
