@@ -302,7 +302,7 @@ Partial Public Class clsReport5
                 ElseIf mRepind = 7 Then
                     mCurCrit = mCurCrit & " AND (A.Crdr=3 or A.Crdr=6) And a.VoucherTakenFrom not in (13,1056)"
                 ElseIf mRepind = 8 Then
-                    mCurCrit = mCurCrit & " AND (A.Crdr=1 or A.Crdr=4) And a.VoucherTakenFrom not in (1038)"
+                    mCurCrit = mCurCrit & " AND (A.Crdr=1 or A.Crdr=4) And a.vouchertype not in (1038)"
                 ElseIf mRepind = 9 Then
                     mCurCrit = mCurCrit & " AND (A.Crdr=2 or A.Crdr=5) "
                 Else
@@ -545,7 +545,7 @@ Partial Public Class clsReport5
                     If mOnlyATMVoucher Then
                         mStrAccSummary.Append(" and a.VoucherTakenFrom = 1008")
                     Else
-                        mStrAccSummary.Append(" and " & mBranchTerm)
+                        mStrAccSummary.Append(" and " & mBranchTerm & mCurCrit)
                     End If
                 Else
                     mStrAccSummary.Append("  and  " & IIf(mOnlyATMVoucher, " a.VoucherTakenFrom = 1008 ", "(" & mBranchTerm & " or a.branchcode <> a.transactioncode ) ") & "  " & mCurCrit)
