@@ -100,7 +100,7 @@ Partial Public Class clsReport5
                     ' #T" on SQL Server.
                     tQry = "  " & bnkWiseClgCrBinary & " select  *  " & FinalCreateQuery & " from " & GetTrnMonthTableName(mSDate, True) & " a   where a.type<26  and a.type>0  and a.CurrencyAmount>=" & mSAmt & " and a.Currencyamount<=" & mEAmt & " and a.auto>=" & mSRec & " and a.auto<=" & mERec & " and a.acno>=" & mSacno & " and a.acno <=" & mEacno & " and a.crdr=2  and a.status <> 1 and a.trndate>='" & GetDateStringForSQL(mSDate, False) & "' and  a.trndate<='" & GetDateStringForSQL(mEDate, False) & "'  and a.authorised = 1  and  " & tmpStrTrn & " "
 
-                    If mSelType <> 0 Then tmpCrQry = tmpCrQry & " and a.type=" & CInt(mSelType)
+                    If mSelType <> 0 Then tQry = tQry & " and a.type=" & CInt(mSelType)
                     If mBranchCode <> HOBRANCHCODE Then tQry = tQry & " and a.TransactionCode = " & mBranchCode
                     If TrnType = 1 Then
                         ' A null SystemGenerated counts as 0, so such rows fall under TrnType 1.
@@ -545,9 +545,9 @@ Partial Public Class clsReport5
                     ' details will disagree.
                     tmpCrQry = Replace(tmpCrQry, "A.Type<26", "A.Type<27")
                     If pDayEB = 1 Then
-                        tmpCrQry = tmpCrQry & " and a.VoucherTakenFrom = 195 "
+                        tmpCrQry = Replace(tmpCrQry, " order by ", " and a.VoucherTakenFrom = 195 order by ")
                     ElseIf pDayEB = 2 Then
-                        tmpCrQry = tmpCrQry & " and a.VoucherTakenFrom in (191,192) "
+                        tmpCrQry = Replace(tmpCrQry, " order by ", " and a.VoucherTakenFrom in (191,192) order by ")
                     End If
                 End If
                 rsBnk = OpenDataTable(tmpCrQry, "", True)
