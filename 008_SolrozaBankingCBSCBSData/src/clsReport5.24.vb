@@ -194,7 +194,7 @@ Partial Public Class clsReport5
                 ' taken, and Acno1/Name1 always keep the row's own account.
                 mstrSelect = "select a.Auto as TrnNo,a.Acno as Acno1,b.Name as Name1," & _
                     " (case when a.fundstrf=1 then (select dr.acno from " & mstrAccTrnTable & " dr where rownum<2 and dr.TDBatchNumber = a.TDBatchNumber And dr.transactioncode = " & mBranchCode & _
-                    " and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "' and a.authorised=1 and NVL(a.status,0)=0 and dr.crdr = (case when a.crdr=1 then 3 else 6 end))" & _
+                    " and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "' and dr.authorised=1 and NVL(dr.status,0)=0 and dr.crdr = (case when a.crdr=1 then 3 else 6 end))" & _
                     " else " & _
                     " (case when a.SystemGenerated=1 and a.acno in (select NostroGLAcNo from Currency where code=a.currencycode) then  " & _
                     " (select dr.AcNo from " & mstrAccTrnTable & " dr,accounts a1 where rownum<2 and dr.Acno = a1.Acno and dr.authorised=1 and NVL(dr.status,0)=0" & _
@@ -202,7 +202,7 @@ Partial Public Class clsReport5
                     " and dr.crdr = (case when a.crdr=1 then 3 else 6 end))" & _
                     " else" & _
                     " a.acno end ) end) as Acno ,  " & _
-                    " (case when a.fundstrf=1 then (select a1.name from " & mstrAccTrnTable & "  dr,accounts a1 where rownum<2 and dr.Acno = a1.Acno and a.authorised=1 and NVL(a.status,0)=0" & _
+                    " (case when a.fundstrf=1 then (select a1.name from " & mstrAccTrnTable & "  dr,accounts a1 where rownum<2 and dr.Acno = a1.Acno and dr.authorised=1 and NVL(dr.status,0)=0" & _
                     " And dr.transactioncode = " & mBranchCode & " and dr.TDBatchNumber = a.TDBatchNumber and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "'" & _
                     " and dr.crdr = case when a.crdr=1 then 3 else 6 end)" & _
                     " else  " & _
@@ -229,7 +229,7 @@ Partial Public Class clsReport5
                 ' alias.
                 mstrSelect = "select a.Auto as TrnNo,a.Acno as Acno1,b.Name as Name1," & _
                     " case when a.fundstrf=1 then (select top 1 dr.acno from " & mstrAccTrnTable & " dr where dr.TDBatchNumber = a.TDBatchNumber And dr.transactioncode = " & mBranchCode & _
-                    " and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "' and a.authorised=1 and IsNull(a.status,0)=0 and dr.crdr = case when a.crdr=1 then 3 else 6 end)" & _
+                    " and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "' and dr.authorised=1 and IsNull(dr.status,0)=0 and dr.crdr = case when a.crdr=1 then 3 else 6 end)" & _
                     " else " & _
                     " (case when a.SystemGenerated=1 and a.acno in (select NostroGLAcNo from Currency where code=a.currencycode) then  " & _
                     " (select top 1 dr.AcNo from " & mstrAccTrnTable & " dr,accounts a1 where dr.Acno = a1.Acno and dr.authorised=1 and IsNull(dr.status,0)=0" & _
@@ -237,7 +237,7 @@ Partial Public Class clsReport5
                     " and dr.crdr = case when a.crdr=1 then 3 else 6 end)" & _
                     " else" & _
                     " a.acno end ) end as Acno ,  " & _
-                    " case when a.fundstrf=1 then (select top 1 a1.name from " & mstrAccTrnTable & " dr,accounts a1 where dr.Acno = a1.Acno and a.authorised=1 and IsNull(a.status,0)=0" & _
+                    " case when a.fundstrf=1 then (select top 1 a1.name from " & mstrAccTrnTable & " dr,accounts a1 where dr.Acno = a1.Acno and dr.authorised=1 and IsNull(dr.status,0)=0" & _
                     " And dr.transactioncode = " & mBranchCode & " and dr.TDBatchNumber = a.TDBatchNumber and dr.trndate='" & GetDateStringForSQL(Cashdate, False) & "'" & _
                     " and dr.crdr = case when a.crdr=1 then 3 else 6 end)" & _
                     " else  " & _
@@ -301,6 +301,8 @@ Partial Public Class clsReport5
                 End If
 
 
+            Else
+                getCashRecPayReport = Nothing : Exit Function
             End If
 
             objReport.m_Report.Database.Tables(0).SetDataSource(rsReport)
@@ -384,7 +386,7 @@ Partial Public Class clsReport5
                 ' fewest accounts upward.
                 strSQL = strSQL & " order by  acno "
             Else
-                strSQL = strSQL & " order by  a.acno "
+                strSQL = strSQL & " order by  acno "
             End If
 
             rsCHigh = OpenDataTable(strSQL, "", True)
