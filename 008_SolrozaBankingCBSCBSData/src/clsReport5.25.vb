@@ -136,7 +136,7 @@ Partial Public Class clsReport5
                     End If
 
                     If Val(CStr(IntStatCode)) = 2 Then
-                        lstr = lstr
+                        lstr = lstr & " and b.code=d." & Selopt & ""
                     Else
                         lstr = lstr & "and c." & Selopt & " = b.Code"
                     End If
@@ -246,21 +246,21 @@ Partial Public Class clsReport5
                     lstr = lstr & " and a.BranchCode=" & mBranchCode & "  and b.code in (" & strCode & ") "
                     lstr = lstr & " and " & GetIsNullForSQL() & "(ac.status, 0) <> 9 And ac.Basetype = 4 "
                 Else
-                    lstr = lstr & " from  AccountMaster a," & FilterType & " b,AccountCodes c,LimitAccount d  "
+                    lstr = lstr & " from  AccountMaster a," & FilterType & " b,AccountCodes c,LimitAccount d , Accounts ac, Customer cu  "
                     If Constitution <> 0 Then
                         lstr = lstr & " , Constitution con "
                     End If
-                    lstr = lstr & " Where a.acno = c.acno  and  d.acno=a.acno and " & GetIsNullForSQL() & "(d.status,0)<>9  "
+                    lstr = lstr & " Where ac.acno = a.acno and ac.customernumber = cu.code and a.acno = c.acno  and  d.acno=a.acno and " & GetIsNullForSQL() & "(d.status,0)<>9  "
                     If Constitution <> 0 Then
                         lstr = lstr & " and cu.Constitution = " & Constitution & " and cu.Constitution = con.code and UPPER(con.langid) ='" & strConst.ToUpper.Trim & "' "
                     End If
                     If Val(CStr(IntStatCode)) = 2 Then
-                        lstr = lstr
+                        lstr = lstr & " and b.code=d." & Selopt & ""
                     Else
                         lstr = lstr & "and c." & Selopt & " = b.Code"
                     End If
-                    ' With a category filter, the advance half picks its accounts through a
-                    ' subquery on Accounts and Customer instead of joining Customer directly.
+                    ' With a category filter, the advance half also limits its accounts through a
+                    ' subquery on Accounts and Customer.
                     lstr = lstr & " And a.BranchCode=" & mBranchCode & "  and b.code in (" & strCode & ")  and c.acno in " & _
                         "(select acno from Accounts where " & GetIsNullForSQL() _
                         & "(status,0)<>9 and Basetype=4 " _
