@@ -114,7 +114,7 @@ Partial Public Class clsReport5
                 strSql.Append(" t.ConvertRate ,   t.ConvertAmount , t.DecimalAmount ,t.toCurrencyCode ,t.ToCurrencyRate   ")
                 strSql.Append(" from TrnCurrencyConversion t ," & strTempMonthlyTrans & " d ")
                 strSql.Append(" where t.Trndate between  '" + GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'  ")
-                strSql.Append(" and t.BranchCode = " & mBranchCode & " and d.Status <> 1 and d.VoucherType <> 1038 and d.type <> 51 ")
+                strSql.Append(" and t.BranchCode = " & mBranchCode & " and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.VoucherType <> 1038 and d.type <> 51 ")
                 strSql.Append(" and d.ScrollID = t.ScrollID and t.trnDate = d.trnDate  and t.BranchCOde = d.branchCOde ")
                 strSql.Append(" and t.currencyCode = d.CurrencyCode and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.CrDr= 1 and t.PaymentDone=1")
 
@@ -125,7 +125,7 @@ Partial Public Class clsReport5
                 strSql.Append(" t.ConvertRate ,   t.ConvertAmount , t.DecimalAmount ,t.toCurrencyCode ,t.ToCurrencyRate   ")
                 strSql.Append(" from TrnCurrencyConversion t ,DailyTransactions d ")
                 strSql.Append(" Where t.Trndate between  '" + GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'  ")
-                strSql.Append(" and t.BranchCode = " & mBranchCode & " and d.Status <> 1 and d.VoucherType <> 1038 and d.type <> 51 ")
+                strSql.Append(" and t.BranchCode = " & mBranchCode & " and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.VoucherType <> 1038 and d.type <> 51 ")
                 strSql.Append(" and d.ScrollID = t.ScrollID and t.trnDate = d.trnDate  and t.BranchCOde = d.branchCOde ")
                 strSql.Append(" and t.currencyCode = d.CurrencyCode and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.CrDr= 1 and t.PaymentDone=1")
 
@@ -205,17 +205,17 @@ Partial Public Class clsReport5
                             strBetDate = " And "
                         End If
                         If DBType = 2 Then
-                            ' Oracle subtracts the working date from TrnDate. SQL Server counts
+                            ' Oracle subtracts TrnDate from the working date. SQL Server counts
                             ' days from TrnDate to the working date, so an entry ten days before
                             ' the working date gives 10 there.
-                            strSql = "select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status ,RemitterName , (Trndate - '" & mWorkingDate & "') as AgingDays,Commission  from pointertransactions where  NVL(status,0)= 0 and CancelRefDAte is Null and   Trndate between '" & GetDateStringForSQL(Stdate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'  " & strBetDate & ""
+                            strSql = "select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status ,RemitterName , (to_date('" & GetDateStringForSQL(mWorkingDate, False) & "') - Trndate) as AgingDays,Commission  from pointertransactions where  NVL(status,0)= 0 and CancelRefDAte is Null and   Trndate between '" & GetDateStringForSQL(Stdate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'  " & strBetDate & ""
                         Else
-                            strSql = "select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status ,RemitterName , AgingDays = DATEDIFF ( day,   Trndate , '" & mWorkingDate & "'),Commission  from pointertransactions where  IsNull(status,0)= 0 and CancelRefDAte is Null and   Trndate between '" & GetDateStringForSQL(Stdate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'  " & strBetDate & ""
+                            strSql = "select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status ,RemitterName , AgingDays = DATEDIFF ( day,   Trndate , '" & GetDateStringForSQL(mWorkingDate, False) & "'),Commission  from pointertransactions where  IsNull(status,0)= 0 and CancelRefDAte is Null and   Trndate between '" & GetDateStringForSQL(Stdate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "'  " & strBetDate & ""
                         End If
 
                     Case 2
-                        ' Each case ends with an open "and" or "And", which the branch filter
-                        ' added below closes. Cancelled rows (status 1) are also limited to a
+                        ' Each case ends with an open "and" or "And", which the filters
+                        ' added below close. Cancelled rows (status 1) are also limited to a
                         ' cancel date between PtDate and PEndate.
                         strSql = "select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status,RemitterName ,0 as AgingDays ,Commission  from pointertransactions where " & GetIsNullForSQL() & "(status,0)= 1 and  CancelRefDAte  between '" & GetDateStringForSQL(PtDate, False) & "'  and '" & GetDateStringForSQL(PEndate, False) & "' and Trndate between '" & GetDateStringForSQL(Stdate, False) & "'  and '" & GetDateStringForSQL(EnDate, False) & "' and "
                     Case 3
@@ -237,10 +237,10 @@ Partial Public Class clsReport5
 
                 ' A branch code of 9999 adds no branch filter.
                 If Not mBranchCode = 9999 Then
-                    strSql = strSql & " branchcode =" & mBranchCode
+                    strSql = strSql & " branchcode =" & mBranchCode & " and "
                 End If
 
-                strSql = strSql & " and Acno =  " & intAcNameCode & " order by  TrnDate "
+                strSql = strSql & " Acno =  " & intAcNameCode & " order by  TrnDate "
                 DBReturnTable = OpenDataTable(strSql, "", True)
 
                 AddToLog("getPointerRep-" & intRepType, strSql)
@@ -298,11 +298,11 @@ Partial Public Class clsReport5
                     End Select
                 Else
                     If Not mBranchCode = 9999 Then
-                        strSql = strSql + " branchcode =" & mBranchCode
+                        strSql = strSql + " branchcode =" & mBranchCode & " and "
                     End If
                     ' The group by is appended only on this path; it is what turns the count and
                     ' sum into per-group totals.
-                    strSql = strSql & " and Acno =  " & intAcNameCode & " group by trndate,status,cancelrefdate "
+                    strSql = strSql & " Acno =  " & intAcNameCode & " group by trndate,status,cancelrefdate "
                 End If
 
                 DBReturnTable = OpenDataTable(strSql, "", True)
