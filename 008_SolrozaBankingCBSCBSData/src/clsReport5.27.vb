@@ -72,27 +72,27 @@ Partial Public Class clsReport5
         ' matches.
         If dblDicgAmt1 > 0 Then
             strGrpDes = "<=" & dblDicgAmt1
-            strSQL = "update " & mTempTableName & " set grpid=1,grpdescr='" & strGrpDes & "' where avgbalance <=" & dblDicgAmt1
+            strSQL = "update " & mTempTableName & " set grpid=1,grpdescr='" & strGrpDes & "' where avgbalance <=" & dblDicgAmt1.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExecuteQuery(strSQL, True, 180)
         End If
         If dblDicgAmt2 > 0 Then
             strGrpDes = ">" & dblDicgAmt1 & " and <=" & dblDicgAmt2
-            strSQL = "update " & mTempTableName & " set grpid=2,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt1 & " and avgbalance<=" & dblDicgAmt2
+            strSQL = "update " & mTempTableName & " set grpid=2,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt1.ToString(System.Globalization.CultureInfo.InvariantCulture) & " and avgbalance<=" & dblDicgAmt2.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExecuteQuery(strSQL, True, 180)
         End If
         If dblDicgAmt3 > 0 Then
             strGrpDes = ">" & dblDicgAmt2 & " and <=" & dblDicgAmt3
-            strSQL = "update " & mTempTableName & " set grpid=3,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt2 & " and avgbalance<=" & dblDicgAmt3
+            strSQL = "update " & mTempTableName & " set grpid=3,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt2.ToString(System.Globalization.CultureInfo.InvariantCulture) & " and avgbalance<=" & dblDicgAmt3.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExecuteQuery(strSQL, True, 180)
         End If
         If dblDicgAmt4 > 0 Then
             strGrpDes = ">" & dblDicgAmt3 & " and <=" & dblDicgAmt4
-            strSQL = "update " & mTempTableName & " set grpid=4,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt3 & " and avgbalance<=" & dblDicgAmt4
+            strSQL = "update " & mTempTableName & " set grpid=4,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt3.ToString(System.Globalization.CultureInfo.InvariantCulture) & " and avgbalance<=" & dblDicgAmt4.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExecuteQuery(strSQL, True, 180)
         End If
         If dblDicgAmt5 > 0 Then
             strGrpDes = ">" & dblDicgAmt4 & " and <=" & dblDicgAmt5
-            strSQL = "update " & mTempTableName & " set grpid=5,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt4 & " and avgbalance<=" & dblDicgAmt5
+            strSQL = "update " & mTempTableName & " set grpid=5,grpdescr='" & strGrpDes & "' where avgbalance >" & dblDicgAmt4.ToString(System.Globalization.CultureInfo.InvariantCulture) & " and avgbalance<=" & dblDicgAmt5.ToString(System.Globalization.CultureInfo.InvariantCulture)
             ExecuteQuery(strSQL, True, 180)
         End If
 
@@ -105,6 +105,7 @@ Partial Public Class clsReport5
         dtTemp = OpenDataTable(strSQL, "", True)
         AddToLog("GetAverageBalRep", strSQL)
         If dtTemp.Rows.Count <= 0 Then
+            DropTableExist(mTempTableName, True)
             BlnDataChk = False
             Return Nothing
         End If
