@@ -169,7 +169,7 @@ SkipAcenoFilter:
                 ' This heading replaces the one picked by pRptType on every current-account-only
                 ' run. The date range and region are still appended when the title is set on the
                 ' report.
-                strHead = "Account Open Register For Opening Date Between " & StDate.ToString("dd/MM/yyyy") & " and " & StDate.ToString("dd/MM/yyyy") & " As On"
+                strHead = "Account Open Register For Opening Date Between " & StDate.ToString("dd/MM/yyyy") & " and " & EnDate.ToString("dd/MM/yyyy") & " As On"
             Else
                 ' Only the open register leaves status-9 limit rows out of SancAmt. The close and
                 ' open/close registers sum every limit row.
@@ -202,7 +202,7 @@ SkipAcenoFilter:
                                         "FROM Category a " & _
                                         "LEFT OUTER JOIN Category b " & _
                                         "ON a.code=b.code " & _
-                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim & "' " & _
+                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim.ToUpper() & "' " & _
                                         "WHERE UPPER(a.LangID)='EN-US') CT on CS.category = CT.Code ")
                     ' These comma-joined tables follow the explicit joins, so the ON clauses above
                     ' cannot refer to b or c. Their conditions sit in the WHERE.
@@ -239,7 +239,7 @@ SkipAcenoFilter:
                                             GetDateStringForSQL(EnDate, False) & "' and b.acno = a.acno), ")
                         mSqlString.Append(" isnull((select top 1 openingbalance from balances b " & _
                                             "where b.trndate > '" & GetDateStringForSQL(EnDate, False) & "' ")
-                        mSqlString.Append(" and b.acno = a.acno ), ")
+                        mSqlString.Append(" and b.acno = a.acno order by b.trndate), ")
                         mSqlString.Append(" isnull((select Openingbalance from accounts m " & _
                                             "where m.acno = a.acno ),0))) as Balance, ")
 
@@ -259,7 +259,7 @@ SkipAcenoFilter:
                                         "FROM Category a " & _
                                         "LEFT OUTER JOIN Category b " & _
                                         "ON a.code=b.code " & _
-                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim & "' " & _
+                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim.ToUpper() & "' " & _
                                         "WHERE UPPER(a.LangID)='EN-US') CT on CS.category = CT.Code ")
                     mSqlString.Append(" ,AccountMaster b,accounttype c  ")
                     mSqlString.Append(" where a.actype=c.code and a.CurrencyCode=c.CurrencyCode and a.acno=b.acno and a.basetype between " & FrmBase & " and " & ToBase)
@@ -333,7 +333,7 @@ SkipAcenoFilter:
                                         "FROM Category a " & _
                                         "LEFT OUTER JOIN Category b " & _
                                         "ON a.code=b.code " & _
-                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim & "' " & _
+                                        "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim.ToUpper() & "' " & _
                                         "WHERE UPPER(a.LangID)='EN-US') CT on CS.category = CT.Code ")
 
                         ' DepositMaster is joined in the WHERE, so an account repeats once per
@@ -370,7 +370,7 @@ SkipAcenoFilter:
                                                 "FROM Category a " & _
                                                 "LEFT OUTER JOIN Category b " & _
                                                 "ON a.code=b.code " & _
-                                                "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim & "' " & _
+                                                "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim.ToUpper() & "' " & _
                                                 "WHERE UPPER(a.LangID)='EN-US') CT on CS.category = CT.Code ")
                             ' The account-type filters sit in the inner join's ON clause. For an
                             ' inner join this restricts rows just as a WHERE would.
@@ -432,7 +432,7 @@ SkipAcenoFilter:
                                                 "FROM Category a " & _
                                                 "LEFT OUTER JOIN Category b " & _
                                                 "ON a.code=b.code " & _
-                                                "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim & "' " & _
+                                                "AND UPPER(b.LangID)='" & System.Threading.Thread.CurrentThread.CurrentUICulture.TextInfo.CultureName.Trim.ToUpper() & "' " & _
                                                 "WHERE UPPER(a.LangID)='EN-US') CT on CS.category = CT.Code ")
                             mSqlString.Append(" inner join accounttype c on a.Actype=c.Code and a.CurrencyCode=c.CurrencyCode and  c.basetype between 6 and 6  and c.code >0 ")
                             ' Non-deposit-taking banks get one row per account. This derived table
@@ -537,7 +537,7 @@ SkipAcSelectQry:
             End If
             If (FrmBase = BaseTypeEnum.CurrentAccount) And (ToBase = BaseTypeEnum.CurrentAccount) Then 'COMBINED OPENED REPORT
 
-                mSqlString2.Append(" select distinct c.alphacode ," & GetIsNullForSQL() & "(case  when " & GetIsNullForSQL() & "(a.status,0) <> 9 And (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.Acno) end,0) as NoofOpen, " & GetIsNullForSQL() & "(case  when a.status = 9 And (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.acno) end,0) as NoofClos ,a.status ,a.AcType  ")
+                mSqlString2.Append(" select distinct c.alphacode ," & GetIsNullForSQL() & "(case  when " & GetIsNullForSQL() & "(a.status,0) <> 9 Or (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.Acno) end,0) as NoofOpen, " & GetIsNullForSQL() & "(case  when a.status = 9 And (" & GetIsNullForSQL() & "(a.status,0) = 9 And a.ClosingDate is not null) then Count(a.acno) end,0) as NoofClos ,a.status ,a.AcType  ")
                 mSqlString2.Append(" from accounttype c,Accounts a LEFT outer join users op ON a.operator=op.code LEFT outer join users sp ON a.supervisor=sp.code ")
                 mSqlString2.Append(" where a.actype=c.code and a.CurrencyCode=c.CurrencyCode and a.basetype = 1 ")
                 mSqlString2.Append(" and a.openingdate between '" & GetDateStringForSQL(StDate, False) & "' and  '" & GetDateStringForSQL(EnDate, False) & "' ")
