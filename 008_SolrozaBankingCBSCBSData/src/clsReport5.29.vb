@@ -150,10 +150,10 @@ Partial Public Class clsReport5
                 ' The balance is converted to a USD equivalent: the balance times its
                 ' currency's NotRate, divided by USD's NotRate. For example, 1000 at NotRate 2
                 ' with a USD NotRate of 50 gives 40.
-                strHead2 = " = ( Case " & _
+                strHead2 = " ( Case " & _
                            " When Cu.NotRate = 1 Then (Am.ClearBalance / (select notrate from currency where Code = 'usd')) " & _
                            " When Cu.Notrate <> 1 Then ((Am.ClearBalance*Cu.NotRate)/(select notrate from currency where Code = 'usd')) " & _
-                           " Else: am.CLearBalance " & _
+                           " Else am.CLearBalance " & _
                            " End " & _
                            " ) as EQINDOL "
             Else
@@ -248,7 +248,7 @@ Partial Public Class clsReport5
                         If DBType = DataBaseTypeEnum.Oracle Then
                             strSQL = " select Branchcode,(Select City from branchmaster b1 where b1.code = aa.branchcode) as Location,  " & _
                                             " Acno,Custno,Name,(Minbalance),Minor ,MOBILENO,  " & _
-                                            strNoOfUNit & _
+                                            Replace(strNoOfUNit, "'No. of Units'", """No. of Units""") & _
                                             "  curr as currency " & _
                                             " from " & _
                                             " (select  a.acno,a.name, " & _
