@@ -97,6 +97,8 @@ Partial Public Class clsReport5
             ' to show.
             If ObjDataTable.Rows.Count <= 0 Then
                 blndata = False
+                ObjReporting.m_Report.Close()
+                ObjReporting.m_Report.Dispose()
                 Return Nothing
             End If
 
@@ -123,6 +125,10 @@ Partial Public Class clsReport5
         Catch e As Exception
             ' Any failure while building or filling the report is rethrown through LANVOVEXError,
             ' tagged with the method name and g_modName.
+            If ObjReporting.m_Report IsNot Nothing Then
+                ObjReporting.m_Report.Close()
+                ObjReporting.m_Report.Dispose()
+            End If
             Throw LANVOVEXError(e, "GetWithLooseChq", g_modName, True)
         End Try
 
