@@ -75,7 +75,7 @@ Partial Public Class clsReport5
             stAcc = ""
 
             Dim dtmTempLoop As Date
-            dtmTempLoop = Stdate
+            dtmTempLoop = DateSerial(Stdate.Year, Stdate.Month, 1)
 
             Dim strTransSQL As New System.Text.StringBuilder
             Dim strTransSQL_D_Temp As New System.Text.StringBuilder
@@ -115,7 +115,7 @@ Partial Public Class clsReport5
 
             If (EnDate = mWorkingDate) Then
                 stAcc = "DailyTransactions"
-                strTransSQL.Append(" select BranchCode, TransactionCode, TrnDate, TDBatchNumber, CurrencyCode, Acno, Amount, CrDr, AcType, Operator, Supervisor,vouchertype,VoucherTakenFrom, status, authorised from ")
+                strTransSQL.Append(" select BranchCode, TransactionCode, TrnDate, TDBatchNumber, CurrencyCode, Acno, Amount, CrDr, AcType, Operator, Supervisor,vouchertype,VoucherTakenFrom, status, authorised, Auto, type from ")
                 strTransSQL.Append(stAcc)
                 ' Every source applies the same base filter: status 0, authorised 1, type below
                 ' 26, and positive branchcode and auto. The report queries below rely on it, and
@@ -193,7 +193,7 @@ Partial Public Class clsReport5
             End If
 
             ' One pass per month: dtmTemp is the first of dtmTempLoop's month and picks the table
-            ' name. dtmTempLoop itself keeps the original day while it moves on a month at a time.
+            ' name. dtmTempLoop itself starts on day 1 of Stdate's month and moves on a month at a time.
             Do While dtmTempLoop <= EnDate
                 dtmTemp = DateSerial(dtmTempLoop.Year, dtmTempLoop.Month, 1)
 
@@ -206,15 +206,16 @@ Partial Public Class clsReport5
                 End If
 
                 ' A table whose name contains MonthlyTrn is added only while blnNodata is still
-                ' False. Every added month source sets blnNodata, so such a table enters the union
-                ' at most once, and only when it is the first table this loop reaches. Other month
+                ' False. Only an added MonthlyTrn source sets blnNodata, so such a table enters the
+                ' union at most once. Other month
                 ' tables are added on every pass. The daily-table block above leaves blnNodata
-                ' alone.
-                If boolQbr = False OrElse blnNodata = False Then
+                ' alone, but sets stAcc to DailyTransactions, so a working date on the 1st, which
+                ' maps to that table here as well, does not add it a second time.
+                If (boolQbr = False OrElse blnNodata = False) AndAlso pTrnTableName <> stAcc Then
 
-                    blnNodata = True
+                    If boolQbr Then blnNodata = True
 
-                    strTransSQL.Append(" select BranchCode, TransactionCode, TrnDate, TDBatchNumber, CurrencyCode, Acno, Amount, CrDr, AcType, Operator, Supervisor,vouchertype,VoucherTakenFrom, status, authorised from ")
+                    strTransSQL.Append(" select BranchCode, TransactionCode, TrnDate, TDBatchNumber, CurrencyCode, Acno, Amount, CrDr, AcType, Operator, Supervisor,vouchertype,VoucherTakenFrom, status, authorised, Auto, type from ")
                     strTransSQL.Append(pTrnTableName)
                     strTransSQL.Append(" where status = 0 and authorised=1 and type <26 and branchcode >0 and auto>0 ")
                     strTransSQL.Append(" and TrnDate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'  ")
@@ -699,7 +700,7 @@ Partial Public Class clsReport5
                         Select Case intTrn
                             Case 1 'Cash
 
-                                pRepTitle = "Consolidated Debit All(Cash/Clearing/Transfer)"
+                                pRepTitle = "Consolidated Credit/Debit Cash"
                                 mSql.Length = 0
 
                                 ' The two database paths count transfer rows as cash in different
@@ -1025,10 +1026,10 @@ Partial Public Class clsReport5
                                 ' that account's deposits total within the range. Otherwise each
                                 ' cash deposit row is tested on its own amount.
                                 If intOptDaily = 1 Then
-                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A, " & _
+                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A inner join " & _
                                                 "(Select acno,trndate from " & pTempTable & " group by acno, TrnDate " & _
                                                 " having sum(Deposit) BetWeen " & StCurrentAmount & " and " & EnCurrentAmount & _
-                                                ") b " & _
+                                                ") b on a.acno = b.acno and a.trndate = b.trndate " & _
                                                 " Left Outer Join Users U1 on A.operator=U1.Code" & _
                                                 " Left Outer Join Users U2 on A.Supervisor=U2.Code " & _
                                                 " where a.acno = b.acno and a.trndate = b.trndate Order By A.Acno,A.TrnDate ")
@@ -1072,9 +1073,9 @@ Partial Public Class clsReport5
                                 mSql.Length = 0
 
                                 If intOptDaily = 1 Then
-                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A, " & _
+                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A inner join " & _
                                               "(Select acno,trndate from " & pTempTable & " group by acno, TrnDate having sum(Deposit) BetWeen " & StCurrentAmount & " and " & EnCurrentAmount & _
-                                              ") b " & _
+                                              ") b on a.acno = b.acno and a.trndate = b.trndate " & _
                                               " Left Outer Join Users U1 on A.operator=U1.Code" & _
                                               " Left Outer Join Users U2 on A.Supervisor=U2.Code " & _
                                               " where a.acno = b.acno and a.trndate = b.trndate Order By A.Acno,A.TrnDate ")
@@ -1133,8 +1134,8 @@ Partial Public Class clsReport5
                                 ExecuteQuery(mSql.ToString, False, 180)
                                 mSql.Length = 0
                                 If intOptDaily = 1 Then
-                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A, " & _
-                                                "(Select acno,trndate from " & pTempTable & " group by acno, TrnDate having sum(Deposit) BetWeen " & StCurrentAmount & " and " & EnCurrentAmount & ") b " & _
+                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A inner join " & _
+                                                "(Select acno,trndate from " & pTempTable & " group by acno, TrnDate having sum(Deposit) BetWeen " & StCurrentAmount & " and " & EnCurrentAmount & ") b on a.acno = b.acno and a.trndate = b.trndate " & _
                                               " Left Outer Join Users U1 on A.operator=U1.Code" & _
                                               " Left Outer Join Users U2 on A.Supervisor=U2.Code " & _
                                               " where a.acno = b.acno and a.trndate = b.trndate Order By A.Acno,A.TrnDate ")
@@ -1162,7 +1163,7 @@ Partial Public Class clsReport5
                                     ' This view has its own column list, including Auto,
                                     ' Particulars and DepositNumber, so the query below can match
                                     ' rows to DepositMaster by DepositNumber.
-                                    strTransSQL.Append(" select acno,branchcode,Auto,trnDate,crdr,Amount,CurrencyCode,Particulars,tdbatchnumber,authorised,fundstrf,transactioncode,type,status,DepositNumber,AcType from ")
+                                    strTransSQL.Append(" select acno,branchcode,Auto,trnDate,crdr,Amount,CurrencyCode,Particulars,tdbatchnumber,authorised,fundstrf,transactioncode,type,status,DepositNumber,AcType,Operator,Supervisor from ")
                                     strTransSQL.Append(stAcc)
                                     strTransSQL.Append(" where status = 0 and authorised=1 and type <26 and branchcode >0 and auto>0 ")
                                     strTransSQL.Append(" union ")
@@ -1219,9 +1220,9 @@ Partial Public Class clsReport5
                                 ' Daily grouping here is by account and DepositDate, not by
                                 ' trndate.
                                 If intOptDaily = 1 Then
-                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A, " & _
+                                    mSql.Append("Select A.*,u1.AlphaCode as Opr, u2.AlphaCode as Spr From " & pTempTable & " A inner join " & _
                                                 "(Select acno, DepositDate from " & pTempTable & " group by acno, DepositDate having sum(Deposit) BetWeen " & _
-                                                StCurrentAmount & " and " & EnCurrentAmount & ") b " & _
+                                                StCurrentAmount & " and " & EnCurrentAmount & ") b on a.acno = b.acno and a.DepositDate = b.DepositDate " & _
                                               " Left Outer Join Users U1 on A.operator=U1.Code" & _
                                               " Left Outer Join Users U2 on A.Supervisor=U2.Code " & _
                                               " where a.acno = b.acno and a.DepositDate = b.DepositDate Order By A.Acno, A.DepositDate ")
@@ -1584,10 +1585,18 @@ Partial Public Class clsReport5
 
                 ' The account list is appended after the final filter and before ORDER BY. Alias a
                 ' matches A, since unquoted identifiers ignore case.
+                Dim vOrderAt As Integer = -1
+                If intCredit = 1 AndAlso intOptDaily = 1 Then vOrderAt = mSql.ToString.LastIndexOf(" Order By ")
                 If pIsForZALDEVIA = True Then
-                    If pZALDEVIAAcno.Trim <> "" Then mSql.Append(" and a.acno in (" & pZALDEVIAAcno.ToString & ")")
+                    If pZALDEVIAAcno.Trim <> "" Then
+                        If vOrderAt >= 0 Then
+                            mSql.Insert(vOrderAt, " and a.acno in (" & pZALDEVIAAcno.ToString & ")")
+                        Else
+                            mSql.Append(" and a.acno in (" & pZALDEVIAAcno.ToString & ")")
+                        End If
+                    End If
                 End If
-                mSql.Append(" order by a.acno,trndate ")
+                If vOrderAt < 0 Then mSql.Append(" order by a.acno,trndate ")
             End If
 
             ' The log entry carries the report title and the final SQL text.
