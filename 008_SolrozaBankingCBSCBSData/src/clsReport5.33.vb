@@ -232,7 +232,7 @@ Optional ByVal strTmpTable As String = "", Optional ByVal iBankNature As Short =
             If iBankNature = Enums.EnumClass.BankNatureEnum.Finacle Then
                 ' This replaces staxpattern, which holds a staxpatterns auto value, with that
                 ' pattern's patterncode. Rows with no match keep their old value.
-                strQuery = " update " & strTmpTable & " set staxpattern = s.patterncode from " & strTmpTable & "  t,staxpatterns s where t.staxpattern=s.auto "
+                strQuery = " update " & strTmpTable & " set staxpattern = s.patterncode from staxpatterns s where " & strTmpTable & ".staxpattern=s.auto "
 
                 If DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
                     ExecuteQuery(strQuery, True, 180)
