@@ -384,7 +384,7 @@ Partial Public Class clsReport5
 
                     Else
                         CType(vRptO.m_Report.ReportDefinition.Sections("PageHeaderSection1").ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
-                        CType(vRptO.m_Report.ReportDefinition.ReportObjects("txtRpt"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "ECS Date Wise Report From " & Stdate.ToShortDateString.ToString & "  To  " & EnDate.ToShortDateString.ToString & " As On " & WorkingDate.ToShortDateString.ToString
+                        CType(vRptO.m_Report.ReportDefinition.ReportObjects("txtRpt"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "ECS Month & Branch Wise Report From " & Stdate.ToShortDateString.ToString & "  To  " & EnDate.ToShortDateString.ToString & " As On " & WorkingDate.ToShortDateString.ToString
                         CType(vRptO.m_Report.ReportDefinition.ReportObjects("Text27"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id :      " & UserId & "/" & TerminalId
                         CType(vRptO.m_Report.ReportDefinition.ReportObjects("Text29"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & Today.ToString
                         vRptO.m_Report.ReportDefinition.Sections("GroupHeaderSection1").SectionFormat.EnableSuppress = False
