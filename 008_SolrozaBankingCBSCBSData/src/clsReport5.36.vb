@@ -44,8 +44,8 @@ Partial Public Class clsReport5
 
         If blnLimitCheck Then
             If dbType = DataBaseTypeEnum.Oracle Then
-                strWhere = "(RenewalDate is null or (RenewalDate + " & LimitGracePeriod & ")) >='" & GetDateStringForSQL(ForDate, False) & "')" & _
-                                " and (docrenewalDate is null or (docrenewalDate + " & LimitGracePeriod & ")) >='" & GetDateStringForSQL(ForDate, False) & "')" & _
+                strWhere = "(RenewalDate is null or (RenewalDate + " & LimitGracePeriod & ") >='" & GetDateStringForSQL(ForDate, False) & "')" & _
+                                " and (docrenewalDate is null or (docrenewalDate + " & LimitGracePeriod & ") >='" & GetDateStringForSQL(ForDate, False) & "')" & _
                                 " and "
             Else
                 strWhere = "(RenewalDate is null or DATEADD(day," & LimitGracePeriod & ",RenewalDate) >='" & GetDateStringForSQL(ForDate, False) & "')" & _
@@ -58,7 +58,7 @@ Partial Public Class clsReport5
 
         If blnDPCheck = True Then
             If dbType = DataBaseTypeEnum.Oracle Then
-                strWhere = strWhere & " (stockrenewaldate IS NULL or (stockrenewaldate + " & LimitGracePeriod & "))>='" & GetDateStringForSQL(ForDate, False) & "' and " & GetIsNullForSQL() & "(todatint,0)=0)) AND "
+                strWhere = strWhere & " (stockrenewaldate IS NULL or ((stockrenewaldate + " & LimitGracePeriod & ")>='" & GetDateStringForSQL(ForDate, False) & "' and " & GetIsNullForSQL() & "(todatint,0)=0)) AND "
             Else
                 strWhere = strWhere & " (stockrenewaldate IS NULL or (DATEADD(DAY," & LimitGracePeriod & ",stockrenewaldate)>='" & GetDateStringForSQL(ForDate, False) & "' and " & GetIsNullForSQL() & "(todatint,0)=0)) AND "
             End If
@@ -137,13 +137,13 @@ Partial Public Class clsReport5
                             End If
                         End If
                         mExcessDp = mDpAmount - mAgClearing
-                        If mExcessDp < 0 Or mOpClear < 0 Then
+                        If mExcessDp < 0 Then
                             If mReportOption = 0 Then
                                 If mAgClearing = 0 Then
                                     newrow = dtmain.NewRow
                                     newrow("Acno") = dtrow("Acno")
                                     newrow("Name") = dtrow("name")
-                                    newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                    newrow("StartDate") = mWorkingDate
                                     newrow("AmtAdvance") = mOpClear
                                     newrow("DP") = mLimitamt
                                     newrow("Clearing") = mPendingclearing
@@ -157,7 +157,7 @@ Partial Public Class clsReport5
                                     newrow = dtmain.NewRow
                                     newrow("Acno") = dtrow("Acno")
                                     newrow("Name") = dtrow("name")
-                                    newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                    newrow("StartDate") = mWorkingDate
                                     newrow("AmtAdvance") = mOpClear
                                     newrow("DP") = mLimitamt
                                     newrow("Clearing") = mPendingclearing
@@ -170,7 +170,7 @@ Partial Public Class clsReport5
                                 newrow = dtmain.NewRow
                                 newrow("Acno") = dtrow("Acno")
                                 newrow("Name") = dtrow("name")
-                                newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                newrow("StartDate") = mWorkingDate
                                 newrow("AmtAdvance") = mOpClear
                                 newrow("DP") = mLimitamt
                                 newrow("Clearing") = mPendingclearing
@@ -205,6 +205,7 @@ Partial Public Class clsReport5
 
                     If mOpClear < 0 And blnNegative = False Then
                         blnNegative = True
+                        newrow = Nothing
                         mPendingclearing = GetClearing(dtrow("Acno"), mWorkingDate)
                         mLimitamt = GetLimit(dtrow("Acno"), 2, mWorkingDate)
                         mAgClearing = 0
@@ -224,7 +225,7 @@ Partial Public Class clsReport5
                                     newrow = dtmain.NewRow
                                     newrow("Acno") = dtrow("Acno")
                                     newrow("Name") = dtrow("name")
-                                    newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                    newrow("StartDate") = mWorkingDate
                                     newrow("AmtAdvance") = mOpClear
                                     newrow("DP") = mLimitamt
                                     newrow("Clearing") = mPendingclearing
@@ -238,7 +239,7 @@ Partial Public Class clsReport5
                                     newrow = dtmain.NewRow
                                     newrow("Acno") = dtrow("Acno")
                                     newrow("Name") = dtrow("name")
-                                    newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                    newrow("StartDate") = mWorkingDate
                                     newrow("AmtAdvance") = mOpClear
                                     newrow("DP") = mLimitamt
                                     newrow("Clearing") = mPendingclearing
@@ -251,7 +252,7 @@ Partial Public Class clsReport5
                                 newrow = dtmain.NewRow
                                 newrow("Acno") = dtrow("Acno")
                                 newrow("Name") = dtrow("name")
-                                newrow("StartDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                                newrow("StartDate") = mWorkingDate
                                 newrow("AmtAdvance") = mOpClear
                                 newrow("DP") = mLimitamt
                                 newrow("Clearing") = mPendingclearing
@@ -262,7 +263,9 @@ Partial Public Class clsReport5
                             End If
                         End If
                     ElseIf mOpClear > 0 And blnNegative = True Then
-                        dtmain.Rows(dtmain.Rows.Count - 1).Item("EndDate") = mWorkingDate.ToString("dd/MM/yyyy")
+                        If newrow IsNot Nothing Then
+                            newrow("EndDate") = mWorkingDate
+                        End If
                         blnNegative = False
                     End If
                     mWorkingDate = DateAdd(DateInterval.Day, 1, mWorkingDate)
@@ -294,7 +297,7 @@ Proceed:
             Return objCallReport.m_Report
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     '********************************************************************************************************
@@ -356,6 +359,7 @@ Proceed:
             Return objCallReport.m_Report
 
         Catch ex As Exception
+            Throw
         End Try
 
     End Function
@@ -383,7 +387,7 @@ Proceed:
 
             Return objCallReport.m_Report
         Catch ex As Exception
-
+            Throw
         End Try
     End Function
     '****************************************************************************************************
