@@ -211,7 +211,7 @@ Partial Public Class clsReport5
                     ' Interest is interest applied but not received in the 12 months up to the NPA
                     ' date. Security sums field 99. netrecovery is credits since the NPA date less
                     ' outward returns.
-                    mSQuery = " Select NPACode,(   select NVL(l.Name,'') from" & vbTab & "NPASubCodeMst l   where NVL(l.NPAcode,0) = NVL(NPACode,0) and NVL(l.NPASubcode,-1) = NVL(am.NPASubcode,-1) and rownum<2) as NPASubcodeDescr " & _
+                    mSQuery = " Select NPACode,(   select NVL(l.Name,'') from" & vbTab & "NPASubCodeMst l   where NVL(l.NPAcode,0) = NVL(am.NPACode,0) and NVL(l.NPASubcode,-1) = NVL(am.NPASubcode,-1) and rownum<2) as NPASubcodeDescr " & _
                                 " , a.BranchCode,NVL(np.classification,'') as npadescr, a.Acno, at.Alphacode ,a.name, clearbalance as Principle, " & _
                                 " NVL((Select sum(Amount) from interestmaster where intnature =1 and intapplydate between add_months(am.npadate,-12) and am.npadate and acno = am.acno),0) " & _
                                 " - NVL((Select sum(Amountrec) from interestmaster where intnature =1 and intapplydate between add_months(am.npadate,-12) and am.npadate and acno = am.acno),0)  as Interest " & _
@@ -229,7 +229,7 @@ Partial Public Class clsReport5
                                 dblLEndAcno & mBrCondition2 & mBrCondition3 & " And A.OpeningDate <= '" & GetDateStringForSQL(vrLStDate, False) & "'  order by NpaCode, a.acno"
                 Else
 
-                    mSQuery = "Select NPACode ,(  select top 1  isnull(l.Name,'') from" & vbTab & "NPASubCodeMst l   where isnull(l.NPAcode,0) = isnull(NPACode,0) and isnull(l.NPASubcode,-1) = isnull(am.NPASubcode,-1)) as NPASubcodeDescr " & _
+                    mSQuery = "Select NPACode ,(  select top 1  isnull(l.Name,'') from" & vbTab & "NPASubCodeMst l   where isnull(l.NPAcode,0) = isnull(am.NPACode,0) and isnull(l.NPASubcode,-1) = isnull(am.NPASubcode,-1)) as NPASubcodeDescr " & _
                                 ", a.BranchCode,isnull(np.classification,'') as npadescr, a.Acno, at.Alphacode ,a.name, clearbalance as Principle,isnull(accumulatedint,0) accumulatedint,  " & _
                                 "isnull((Select sum(Amount) from interestmaster where intnature =1 and intapplydate between dateadd(year, -1, am.npadate) and am.npadate and acno = am.acno),0) " & _
                                 " - isnull((Select sum(Amountrec) from interestmaster where intnature =1 and intapplydate between dateadd(year, -1, am.npadate) and am.npadate and acno = am.acno),0)  as Interest " & _
@@ -341,7 +341,7 @@ Partial Public Class clsReport5
                              "                                                  NVL((Select sum(Amount) from interestmaster where intnature =1 and intapplydate between add_months(am.npadate,-12) and am.npadate " & _
                              "and acno = am.acno) - NVL((Select sum(Amountrec) from interestmaster where intnature =1 and intapplydate between add_months(am.npadate,-12) and am.npadate and acno = am.acno),0),0)/100000 as Interest, " & _
                              " NVL((Select sum(sd.valuen) from  SecurityData sd where sd.acno = am.acno and sd.fieldnumber = 99 and NVL(sd.valuen,0) <> 0 ),0) as Security ,( " & _
-                             "select  nvl(l.Name,'') from" & vbTab & "NPASubCodeMst l   where(nvl(l.NPAcode, -1) = nvl(NPACode, -1)) " & _
+                             "select  nvl(l.Name,'') from" & vbTab & "NPASubCodeMst l   where(nvl(l.NPAcode, -1) = nvl(am.NPACode, -1)) " & _
                              " and nvl(l.NPASubcode,-1) = nvl(np.NPASubcode,-1))  as NPASubcodeDescr " & _
                              "  from accountmaster am left outer join inpaparameter np on np.code = (case when npacode = 0 or npacode is null then 1 else npacode end) " & _
                              "and nvl(np.Npasubcode,-1) = nvl(am.Npasubcode,-1) , accounts a where basetype in (4,5) " & mLastTrfStr & _
@@ -358,7 +358,7 @@ Partial Public Class clsReport5
                              " and am.npadate and acno = am.acno) - Isnull((Select sum(Amountrec) from interestmaster where intnature =1 and intapplydate between dateadd(year, -1, am.npadate) and am.npadate and acno = am.acno),0),0)" & _
                              "/100000 as Interest, " & _
                              " isnull((Select sum(sd.valuen) from  SecurityData sd where sd.acno = am.acno and sd.fieldnumber = 99 and isnull(sd.valuen,0) <> 0 ),0) as Security ,( " & _
-                             "select  isnull(l.Name,'') from" & vbTab & "NPASubCodeMst l   where(isnull(l.NPAcode, -1) = isnull(NPACode, -1)) " & _
+                             "select  isnull(l.Name,'') from" & vbTab & "NPASubCodeMst l   where(isnull(l.NPAcode, -1) = isnull(am.NPACode, -1)) " & _
                              " and isnull(l.NPASubcode,-1) = isnull(np.NPASubcode,-1))  as NPASubcodeDescr " & _
                              "  from accountmaster am left outer join inpaparameter np on np.code = (case when npacode = 0 or npacode is null then 1 else npacode end) " & _
                              "and isnull(np.Npasubcode,-1) = isnull(am.Npasubcode,-1) , accounts a where basetype in (4,5) " & mLastTrfStr & _
