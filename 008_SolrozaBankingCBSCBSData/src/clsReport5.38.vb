@@ -387,7 +387,7 @@ Partial Public Class clsReport5
                 TotDue = 0
             Next
 
-            If rsTable1.Rows.Count > 0 Then
+            If rsTable2.Rows.Count > 0 Then
                 drRow3 = rsTable2.NewRow
                 drRow3("Name") = "Grand Total : "
                 drRow3("Limit") = GrdTotLimit
