@@ -76,7 +76,7 @@ Partial Public Class clsReport5
         Dim rsFmAcNo As DataTable
         strQuery = "select min(acno) as minacno from accounts where basetype in (" & GetBaseTypeList(Basetype) & ")"
         rsFmAcNo = OpenDataTable(strQuery, "", True)
-        If rsFmAcNo.Rows.Count > 0 Then
+        If rsFmAcNo.Rows.Count > 0 AndAlso Not IsDBNull(rsFmAcNo.Rows(0).Item(0)) Then
             Return rsFmAcNo.Rows(0).Item(0)
         End If
     End Function
@@ -89,7 +89,7 @@ Partial Public Class clsReport5
         Dim rsTmAcNo As DataTable
         strQuery = "select max(acno) as minacno from accounts where basetype in(" & GetBaseTypeList(Basetype) & ")"
         rsTmAcNo = OpenDataTable(strQuery, "", True)
-        If rsTmAcNo.Rows.Count > 0 Then
+        If rsTmAcNo.Rows.Count > 0 AndAlso Not IsDBNull(rsTmAcNo.Rows(0).Item(0)) Then
             Return rsTmAcNo.Rows(0).Item(0)
         End If
     End Function
@@ -184,9 +184,11 @@ Partial Public Class clsReport5
                 ' Str adds a leading space before a positive number, and Trim removes it.
                 CType(ObjReport.m_Report.ReportDefinition.ReportObjects("txtuser"), TextObject).Text = "User Id : " & Trim(userid) & "/" & Trim(Str(terminalid))
 
+                blnData = True
+                GetBalBookGrpSubGrp = ObjReport.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True
-            GetBalBookGrpSubGrp = ObjReport.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetBalBookGrpSubGrp", g_modName, True)
         Finally
@@ -295,9 +297,11 @@ Partial Public Class clsReport5
                 CType(ObjReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text14"), TextObject).Text = "Saving/Current Balance Short From Date : " & dtFDate & " To Date : " & dtTDate & "  As on date " & mworkingdate
                 CType(ObjReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text13"), TextObject).Text = gStrRepHeader
                 CType(ObjReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text16"), TextObject).Text = userid & " / " & terminalid
+                blnData = True
+                GetSBCABalanceShort = ObjReport.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True
-            GetSBCABalanceShort = ObjReport.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetSBCABalanceShort", g_modName, True)
         Finally
