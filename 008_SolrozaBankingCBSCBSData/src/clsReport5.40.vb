@@ -128,7 +128,10 @@ Partial Public Class clsReport5
                     mhead = mhead & " (Normal-Posted) "
 
                     'maintable
-                    mclhead = mclhead & " and " & GetIsNullForSQL() & "(t.status,0)=2 and t.ClgType in " & ClgTypeCodeForMCC & "  "
+                    mclhead = mclhead & " and " & GetIsNullForSQL() & "(t.status,0)=2 "
+                    If ClgTypeCodeForMCC <> "" Then
+                        mclhead = mclhead & " and t.ClgType in " & ClgTypeCodeForMCC & "  "
+                    End If
                 End If
 
                 Select Case mintClgType
@@ -157,6 +160,7 @@ Partial Public Class clsReport5
                     mclhead = mclhead & " and t.type=" & mSelType
                 End If
                 mclhead = mclhead & " and t.authorised = 1 "
+                mclhead = mclhead & " and " & FCurrCode
 
 
                 Main_Query.Append(mclhead)
