@@ -332,9 +332,9 @@ Partial Public Class clsReport5
                 CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRep"), TextObject).Text = "Staff Loan A/c Balance Listing:  As on date " & mworkingdate
                 CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), TextObject).Text = gStrRepHeader
                 CType(objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & " / " & terminalid
+                blnData = True
+                GetStaffLoanBal = objReport.m_Report
             End If
-            blnData = True
-            GetStaffLoanBal = objReport.m_Report
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetStaffLoanBal", g_modName, True)    '<ERROR TRAP>
