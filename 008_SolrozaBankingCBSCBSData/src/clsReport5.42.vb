@@ -321,6 +321,8 @@ Partial Public Class clsReport5
                 ' With no rows this returns Nothing, unlike GetFDInterestRegDayBegin.
                 If dtDepositdata.Rows.Count = 0 Then
                     blnData = False
+                    cReport.m_Report.Close()
+                    cReport.m_Report.Dispose()
                     Return Nothing
                 End If
 
@@ -328,7 +330,7 @@ Partial Public Class clsReport5
 
                 ' This layout finds its header area by the name PageHeaderArea1, not by index.
                 DirectCast(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtRepTitle"), TextObject).Text =
-                "Satements Of Fixed Deposits As on date " & mworkingdate
+                "Satements Of Fixed Deposits As on date " & CDate(pFDate)
                 DirectCast(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtbrname"), TextObject).Text = gStrRepHeader
                 DirectCast(cReport.m_Report.ReportDefinition.Areas.Item("PageHeaderArea1").Sections(0).ReportObjects.Item("txtuserid"), TextObject).Text =
                    userid & " / " & terminalid
@@ -372,6 +374,8 @@ Partial Public Class clsReport5
                 dtResult = OpenDataTable(mStrQry, "", True)
                 If dtResult.Rows.Count = 0 Then
                     blnData = False
+                    cReport.m_Report.Close()
+                    cReport.m_Report.Dispose()
                     Return Nothing
                 End If
 
