@@ -44,12 +44,13 @@ Partial Public Class clsReport5
 
         Try
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' The suffix is the current time to the second, so each call works on its own
-                ' set of tables. On SQL Server the "#" prefix makes them session temp tables;
-                ' on Oracle they are real tables that Finally drops.
-                tmpCTable = "NRBPLandBL" & Now.ToString("ddMMyyhhmmss")
-                tmpCurrTable = "Curr" & Now.ToString("ddMMyyhhmmss")
-                tmpPreCurrTable = "CurrPreYearDt" & Now.ToString("ddMMyyhhmmss")
+                ' On Oracle the suffix joins the time with a random part, so each call works on
+                ' its own set of tables. On SQL Server the "#" prefix makes them session temp
+                ' tables; on Oracle they are real tables that Finally drops.
+                Dim tmpSuffix As String = Now.ToString("HHmmss") & Guid.NewGuid.ToString("N").Substring(0, 10)
+                tmpCTable = "NRBPLandBL" & tmpSuffix
+                tmpCurrTable = "Curr" & tmpSuffix
+                tmpPreCurrTable = "CurrPreYearDt" & tmpSuffix
             Else
                 tmpCTable = "#NRBPLandBL" & Now.ToString("ddMMyyhhmmss")
                 tmpCurrTable = "#Curr" & Now.ToString("ddMMyyhhmmss")
@@ -119,11 +120,11 @@ Partial Public Class clsReport5
                 Case EnumClass.DataBaseTypeEnum.SQLServer
                     RptTable = OpenDataTable(sqlPre)
             End Select
-            ' strRegionDate and curDate are set only when pFDate has a row in regiondatemst.
+            ' strRegionDate is set only when pFDate has a row in regiondatemst.
             ' Every prior-year balance query below uses curDate as its cutoff.
+            curDate = dtPrYearDate
             If RptTable.Rows.Count >= 1 Then
                 strRegionDate = RptTable.Rows(0).Item("RegionDate")
-                curDate = dtPrYearDate
                 ' The region year is the first four characters of the region date. For
                 ' example, "2079/01/15" gives 2079. A non-numeric start throws here under
                 ' Option Strict Off.
@@ -402,7 +403,7 @@ Partial Public Class clsReport5
                         tmpSQL.Append(" and trndate >='" & GetDateStringForSQL(pFDate) & "'; ")
                         tmpSQL.Append(" select * into #tmpbalPreviousDate from balances b inner join glheadfinalmapping f  on b.acno =f.glacno where branchcode =" & pBrCode)
                         tmpSQL.Append(" and trndate >='" & GetDateStringForSQL(curDate) & "'; ")
-                        tmpSQL.Append(" Select 3 as Reporttype,Clearbalance=isnull((select closingbalance from #tmpbalFromDate where acno=f.glacno and branchcode=" & pBrCode & " and trndate='" & GetDateStringForSQL(pFDate) & "'), ")
+                        tmpSQL.Append(" Select " & mReportOption & " as Reporttype,Clearbalance=isnull((select closingbalance from #tmpbalFromDate where acno=f.glacno and branchcode=" & pBrCode & " and trndate='" & GetDateStringForSQL(pFDate) & "'), ")
                         tmpSQL.Append(" isnull((select top 1 openingbalance from #tmpbalFromDate where acno=f.glacno  and branchcode=" & pBrCode & " and trndate>'" & GetDateStringForSQL(pFDate) & "' order by trndate), ")
                         tmpSQL.Append(" (select  openingbalance from accounts where acno=f.glacno and branchcode=" & pBrCode & "))), ")
 
@@ -456,9 +457,9 @@ Partial Public Class clsReport5
             ' amount, so each is multiplied by the NotRate of its own date: D from
             ' tmpPreCurrTable and C from tmpCurrTable.
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                strSql = "update " & tmpCTable & " t set (ClosingBalance,ClearBalance)=(select T.ClosingBalance * D.NotRate, T.ClearBalance * C.NotRate " & _
-                              " From " & tmpCTable & " T, Accounts A, " & tmpCurrTable & " C," & _
-                              tmpPreCurrTable & " D Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
+                strSql = "update " & tmpCTable & " t set (ClosingBalance,ClearBalance)=(select t.ClosingBalance * D.NotRate, t.ClearBalance * C.NotRate " & _
+                              " From Accounts A, " & tmpCurrTable & " C," & _
+                              tmpPreCurrTable & " D Where t.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
                               " where t.acno in (select t.acno from  " & tmpCTable & " T, Accounts A, " & tmpCurrTable & " C," & _
                               tmpPreCurrTable & " D Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) "
 
