@@ -228,9 +228,11 @@ Partial Public Class clsReport5
                 CType(odjViewer.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRep"), TextObject).Text = "FDOD Activation Limit Register For Activation Date Between " & CDate(mFromDt).ToString("dd/MM/yyyy") & " and " & CDate(mTodate).ToString("dd/MM/yyyy") & " on date " & mworkingdate
                 CType(odjViewer.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), TextObject).Text = gStrRepHeader
                 CType(odjViewer.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & " / " & terminalid
+                blnData = True
+                Return odjViewer.m_Report
             End If
-            blnData = True
-            Return odjViewer.m_Report
+            blnData = False
+            Return Nothing
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetFDODActiveLmtReg", g_modName, True)
