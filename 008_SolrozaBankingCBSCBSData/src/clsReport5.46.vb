@@ -254,6 +254,11 @@ Partial Public Class clsReport5
 				ds = Nothing
 			End If
 
+			If Not blndata AndAlso Not IsNothing(objDayBookReport) AndAlso Not IsNothing(objDayBookReport.m_Report) Then
+				objDayBookReport.m_Report.Close()
+				objDayBookReport.m_Report.Dispose()
+			End If
+
 			objDayBookReport = Nothing
 
 		End Try
