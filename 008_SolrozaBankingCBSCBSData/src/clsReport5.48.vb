@@ -266,33 +266,33 @@ Partial Public Class clsReport5
 
                 With dttransDummy
                     For Each dr In dttransDummy.Rows
-                        ' The 57-column layout needs the name to be at most 42 characters,
-                        ' otherwise the pad count goes negative and New String throws. For
+                        ' The 57-column layout fits names of at most 42 characters; a longer
+                        ' name gets no padding. For
                         ' example, a 30-character name gives mStrLen 45, so 12 spaces follow and
                         ' the currency code starts at column 57.
-                        mStrLen = Len(IIf(IsDBNull(Trim(dr.Item(1))), 0, Trim(dr.Item(1)))) + 15 ' CBS-113 - Length Varied from 55 to 57
-                        StrHead = Trim(IIf(IsDBNull(dr.Item(1)), "", dr.Item(1))) & New String(" ", 57 - mStrLen) & dr.Item("currencycode") ' CBS-113 - Length Varied from 55 to 57
+                        mStrLen = Len(If(IsDBNull(dr.Item(1)), "", Trim(dr.Item(1)))) + 15 ' CBS-113 - Length Varied from 55 to 57
+                        StrHead = Trim(IIf(IsDBNull(dr.Item(1)), "", dr.Item(1))) & New String(" ", Math.Max(0, 57 - mStrLen)) & dr.Item("currencycode") ' CBS-113 - Length Varied from 55 to 57
                         StrHead = StrHead & "               " & dr.Item(2) & New String(" ", 5)
                         ' Two decimals always, with at least one integer digit. For example, 0.5
                         ' becomes "0.50".
                         mtempStr = VB6.Format(dr.Item(0), "#0.00")
                         If i = 1 Then
-                            mStrLen = Len(Trim(dr.Item(1))) + 5
+                            mStrLen = Len(Trim(dr.Item(1) & "")) + 5
                             ' Account-wise lines keep only the first 5 characters of column 1,
                             ' padded with spaces when shorter. Column 2 sits in brackets padded to
                             ' 44 columns, and the count in column 3 is right-aligned in 6.
-                            StrHead = Left(Trim(dr.Item(1)) & "   ", 5) & "(" & Trim(dr.Item(2)) & ")" & Space(44 - Len(Trim(dr.Item(2)))) ' CBS-113 - Length Varied from 41 to 44
+                            StrHead = Left(Trim(dr.Item(1) & "") & "   ", 5) & "(" & Trim(dr.Item(2)) & ")" & Space(Math.Max(0, 44 - Len(Trim(dr.Item(2))))) ' CBS-113 - Length Varied from 41 to 44
                             StrHead = StrHead & Space(6 - Len(dr.Item(3))) & dr.Item(3)
                         ElseIf i = 2 Then
-                            mStrLen = Len(Trim(dr.Item(1))) + 15
+                            mStrLen = Len(Trim(dr.Item(1) & "")) + 15
                             ' Column 1 plus its padding fills 51 columns here. For example, a
                             ' 20-character name gives 31 spaces.
-                            StrHead = Trim(dr.Item(1)) & New String(" ", 66 - mStrLen) & Space(6 - Len(dr.Item(2))) & dr.Item(2) & dr.Item("currencycode")
+                            StrHead = Trim(dr.Item(1) & "") & New String(" ", Math.Max(0, 66 - mStrLen)) & Space(6 - Len(dr.Item(2))) & dr.Item(2) & dr.Item("currencycode")
                         Else
                             ' mStrLen is not reset for this block, so the padding uses the length
                             ' from the first line of the loop (name length + 15). For example, a
                             ' 10-character name gives 41 spaces.
-                            StrHead = Trim(dr.Item(1)) & New String(" ", 66 - mStrLen) & Space(6 - Len(dr.Item(2))) & dr.Item(2) & Space(6 - Len(dr.Item(2))) & dr.Item("currencycode")
+                            StrHead = Trim(dr.Item(1) & "") & New String(" ", Math.Max(0, 66 - mStrLen)) & Space(6 - Len(dr.Item(2))) & dr.Item(2) & Space(6 - Len(dr.Item(2))) & dr.Item("currencycode")
                         End If
 
                         ' The amount is right-aligned in a 15-column field. For example, "1234.50"
@@ -354,6 +354,10 @@ Partial Public Class clsReport5
             ' still clears the tables.
             Throw LANVOVEXError(ex, "GetBankWiseClgScroll_SP", g_modName, True)
         Finally
+            If Not blndata AndAlso Not IsNothing(objRepprt) AndAlso Not IsNothing(objRepprt.m_Report) Then
+                objRepprt.m_Report.Close()
+                objRepprt.m_Report.Dispose()
+            End If
             If Not IsNothing(dttrans) Then
                 dttrans.Clear()
                 dttrans.Dispose()
