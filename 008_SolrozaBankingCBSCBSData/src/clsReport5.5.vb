@@ -121,8 +121,8 @@ Partial Public Class clsReport5
                         dblAcNo = DrTmp("acno")
                         dtTransDate = DrTmp("TrnDate")
                         strSQL = "select closingbalance from balances where acno = " & dblAcNo & _
-                            " and trndate <= '" & GetDateStringForSQL(dtTransDate, False) & _
-                            "' order by trndate"
+                            " and trndate < '" & GetDateStringForSQL(dtTransDate, False) & _
+                            "' order by trndate desc"
                         dtBalData = OpenDataTable(strSQL, "", True)
                         ' With no balance row, or a null closing balance, the running balance
                         ' starts from 0.
