@@ -121,7 +121,7 @@ Partial Public Class clsReport4
                 Catch ex As Exception
                 End Try
             Else
-                GetNotAppliedInterestRep = Nothing : Exit Function
+                blnData = False : GetNotAppliedInterestRep = Nothing : Exit Function
             End If
             callrpt.m_Report.Database.Tables(0).SetDataSource(rs)
             blnData = True
@@ -157,7 +157,7 @@ Partial Public Class clsReport4
                 Catch ex As Exception
                 End Try
             Else
-                GETPELRegularIrrregularBonusList = Nothing : Exit Function
+                blnData = False : GETPELRegularIrrregularBonusList = Nothing : Exit Function
             End If
             callrpt.m_Report.Database.Tables(0).SetDataSource(rs)
 
