@@ -42,26 +42,26 @@ Partial Public Class clsReport4
                     mTableName = "monthlytrnview"
                 End If
 
-                ' On Oracle, the left join gives one row per matching transaction, not a sum per
-                ' account. An account with no transactions in range still gets one row, with null
-                ' Credit and Debit.
+                ' On Oracle, the left join gives one row per account, summing its transactions
+                ' at the account's branch. An account with no transactions in range still gets
+                ' one row, with null Credit and Debit.
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    ' The opening balance is the Balances row at the latest TrnDate on or after
+                    ' The opening balance is the Balances row at the earliest TrnDate on or after
                     ' the start date. With no such row it falls back to the account master's clear
                     ' balance.
                     mSqlStr = "select c.empid,a.acno,a.name,a.customernumber,at.code,at.Alphacode,at.AccountName," & _
                               " t.credit, t.debit, NVL((Select bl.OpeningBalance From Balances bl where bl.BranchCode = " & _
-                              mbranchcode & " And bl.Acno = a.acno and bl.trndate = (Select Max(TrnDate) From balances b2 where b2.acno = a.acno " & _
+                              mbranchcode & " And bl.Acno = a.acno and bl.trndate = (Select Min(TrnDate) From balances b2 where b2.acno = a.acno " & _
                               " and b2.trndate >= '" & GetDateStringForSQL(mvarStDate, False) & "'))  ,(am.clearbalance)) as OpBAL  " & _
                               "  from  accounts a " & _
                               " inner join accounttype at on a.actype = at.code " & _
                               " inner join accountmaster am on  am.acno = a.acno and a.branchcode = am.branchcode " & _
                               " inner join customer c on a.customernumber = c.code " & _
-                              " Left Outer join (Select BranchCode, Acno, (case when crdr <=3 then amount else 0 end) as Credit," & _
-                              " (case  when crdr > 3 then amount else 0 end) as Debit From " & mTableName & _
+                              " Left Outer join (Select BranchCode, Acno, sum(case when crdr <=3 then amount else 0 end) as Credit," & _
+                              " sum(case  when crdr > 3 then amount else 0 end) as Debit From " & mTableName & _
                               " where Authorised = 1 and NVL(status,0)  = 0 and type < 26 and trndate between " & _
                               "'" & GetDateStringForSQL(mvarStDate, False) & "'" & " and '" & GetDateStringForSQL(mvarEnDate, False) & "'" & _
-                              " And Actype between " & pFAcType & " and " & pTAcType & ") t on t.acno = a.acno " & _
+                              " And Actype between " & pFAcType & " and " & pTAcType & " Group By BranchCode, Acno) t on t.acno = a.acno and t.branchcode = a.branchcode " & _
                               " where a.basetype = 5 and at.borroweractype <> 0  and NVL(a.Status,0) <> 9 and a.branchcode = " & _
                               mbranchcode & " and c.empid between " & pFAcno & " and " & pTAcno & _
                               " and at.code between " & pFAcType & " and  " & pTAcType
