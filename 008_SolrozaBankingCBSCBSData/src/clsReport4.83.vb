@@ -47,14 +47,14 @@ Partial Public Class clsReport4
 
                 If DBType = VSTLEnums.DataBaseTypeEnum.Oracle Then
 
-                    ' In the Oracle query transactions are left joined row by row, so an account
-                    ' appears once per matching transaction, or once with null Credit and Debit.
-                    ' The opening balance falls back to am.clearbalance when Balances has no row
-                    ' on or after the start date.
+                    ' In the Oracle query transactions are summed per account at its branch before
+                    ' the left join, so an account appears once, with null Credit and Debit when it has
+                    ' none. The opening balance is the earliest Balances row on or after the start date,
+                    ' and falls back to am.clearbalance when Balances has no row on or after that date.
                     mSQL = "select c.empid,a.acno," & _
                     "a.name,a.customernumber,at.code,at.Alphacode," & _
                     "at.AccountName, t.credit, t.debit, NVL((Select bl.OpeningBalance From Balances bl where bl.BranchCode = " & mbranchcode & _
-                    " And bl.Acno = a.acno and bl.trndate = (Select Max(TrnDate) From balances b2 where b2.acno = a.acno " & _
+                    " And bl.Acno = a.acno and bl.trndate = (Select Min(TrnDate) From balances b2 where b2.acno = a.acno " & _
                     " and b2.trndate >= '" & GetDateStringForSQL(mvarStDate, False) & "'))  ,(am.clearbalance)) as OpBAL," & _
                     "a.branchcode,a.currencycode    from  accounts a  " & _
                     "inner join accounttype at on a.actype = at.code " & _
@@ -62,11 +62,11 @@ Partial Public Class clsReport4
                     " inner join customer c on a.customernumber = c.code " & _
                     " Left Outer join " & _
                     "(Select BranchCode, Acno, " & _
-                    "(case when crdr <=3 then amount else 0 end) as Credit, " & _
-                    "(case  when crdr > 3 then amount else 0 end) as Debit " & _
+                    "sum(case when crdr <=3 then amount else 0 end) as Credit, " & _
+                    "sum(case  when crdr > 3 then amount else 0 end) as Debit " & _
                     "From " & tbl & " where Authorised = 1 and NVL(status,0)  = 0 and type < 26 and trndate " & _
                     "between '" & GetDateStringForSQL(mvarStDate, False) & "' and '" & GetDateStringForSQL(mvarEnDate, False) & "'" & _
-                    " And Actype between " & pFAcType & " and " & pTAcType & ") t on t.acno = a.acno " & _
+                    " And Actype between " & pFAcType & " and " & pTAcType & " Group By BranchCode, Acno) t on t.acno = a.acno and t.branchcode = a.branchcode " & _
                     " where a.basetype = 5 and at.borroweractype <> 0 " & _
                     " and NVL(a.Status,0) <> 9 and a.branchcode = " & mbranchcode & " and a.acno between " & pFAcno & " and " & pTAcno & _
                     " and at.code between " & pFAcType & " and  " & pTAcType
