@@ -136,7 +136,7 @@ Partial Public Class clsReport4
                     strSqlLiTable = strSqlLiTable & " and acno in (select acno from " & strAccountsTable & ") group by acno "
                     ExecuteQuery(strSqlLiTable, True, 180)
 
-                    strSqlLiTable = "select * into " & strBalancesTable & " from balances where acno in (select * from " & strAccountsTable & ") and trndate between '" & GetDateStringForSQL(mFAcOpenDate, False) & "' and '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                    strSqlLiTable = "select * into " & strBalancesTable & " from balances where acno in (select * from " & strAccountsTable & ") and trndate >= '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
                     ExecuteQuery(strSqlLiTable, True, 180)
 
                 Else
@@ -156,7 +156,7 @@ Partial Public Class clsReport4
                     ExecuteQuery(strSqlLiTable, False, 180)
                     ExecuteQuery("alter table " & strLimitAcTable & " alter column acno numeric(15,0) not null", False, 180)
                     ExecuteQuery("alter table " & strLimitAcTable & " add constraint pk_lm" & Now.ToString("ddmmyyhhmmssfftt") & terminalid & " primary key(acno)", False, 180)
-                    strSqlLiTable = "select * into " & strBalancesTable & " from balances where acno in (select * from " & strAccountsTable & ") and trndate between '" & GetDateStringForSQL(mFAcOpenDate, False) & "' and '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
+                    strSqlLiTable = "select * into " & strBalancesTable & " from balances where acno in (select * from " & strAccountsTable & ") and trndate >= '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
                     ExecuteQuery(strSqlLiTable, False, 180)
                     ExecuteQuery("alter table " & strBalancesTable & " alter column acno numeric(15,0) not null", False, 180)
                     ExecuteQuery("alter table " & strBalancesTable & " alter column trndate datetime not null", False, 180)
@@ -166,7 +166,7 @@ Partial Public Class clsReport4
                 Dim strBalanceAc As String
 
                 If DBType = 2 Then
-                    strBalanceAc = "nvl((select closingbalance from " & strBalancesTable & " where acno=a.acno and trndate='" & GetDateStringForSQL(mTAcOpenDate, False) & "' and rownum < 2), nvl((select openingbalance from " & strBalancesTable & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & "' and rownum < 2 ),  (nvl(a.openingbalance,0)))) Balance "
+                    strBalanceAc = "nvl((select closingbalance from " & strBalancesTable & " where acno=a.acno and trndate='" & GetDateStringForSQL(mTAcOpenDate, False) & "' and rownum < 2), nvl((select openingbalance from " & strBalancesTable & " where acno=a.acno and trndate=(select min(trndate) from " & strBalancesTable & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & "') and rownum < 2 ),  (nvl(a.openingbalance,0)))) Balance "
                 Else
 
                     strBalanceAc = "(select closingbalance= isnull((select top 1 closingbalance from " & strBalancesTable & " where acno=a.acno and trndate='" & GetDateStringForSQL(mTAcOpenDate, False) & "'), isnull((select top 1 openingbalance from " & strBalancesTable & " where acno=a.acno and trndate>'" & GetDateStringForSQL(mTAcOpenDate, False) & "' order by trndate),  (isnull(a.openingbalance,0))))) Balance "
