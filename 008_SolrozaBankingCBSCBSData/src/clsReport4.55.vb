@@ -139,23 +139,22 @@ Partial Public Class clsReport4
             Else
                 ' For cash credit, filter 1 keeps accounts whose renewal date has passed or whose
                 ' balance exceeds drawing power. Filter 2 needs both the reverse conditions,
-                ' strictly, so a renewal date equal to the working date or a balance equal to
-                ' drawing power falls in neither filter.
+                ' and both include equality.
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     If mOverdue = 1 Then
                         strcond1 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
                                    "or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        strcond1 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
-                                   "and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
+                        strcond1 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
+                                   "and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 Else
                     If mOverdue = 1 Then
                         strcond1 = " and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
                                    "or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        strcond1 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
-                                   "and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) > abs(b.ClearBalance))) "
+                        strcond1 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) " & _
+                                   "and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 End If
                 StrSQL = "select b.DrInterestApplDate ,l.code as Grcode,a.BaseType, at.code,at.AlphaCode, a.acno,a.name,c1.ResAddress1,c1.ResAddress2," & GetIsNullForSQL & "(c1.REsPhone1,'') as ResPhone1," & GetIsNullForSQL & "(c1.ResPhone2,'') as ResPhone2,  " & _
