@@ -135,19 +135,18 @@ Partial Public Class clsReport4
             Else
                 ' Cash credit counts as overdue (1) when the renewal date is before the working
                 ' date or the total drawing power is below the absolute balance. Filter 2 needs
-                ' both opposite conditions, strictly. Accounts exactly at the renewal date or the
-                ' limit match neither filter.
+                ' both opposite conditions, and both include equality.
                 If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                     If mOverdue = 1 Then
                         str2 = " and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        str2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) > abs(b.ClearBalance))) "
+                        str2 = "and ( ((select renewaldate from  LimitAccount where acno=a.acno and RowNum<=1 and " & GetIsNullForSQL() & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and NVL(status,0)<>9 and NVL(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 Else
                     If mOverdue = 1 Then
                         str2 = " and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) < '" & GetDateStringForSQL(mWorkingDate, False) & "' ) or ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) < abs(b.ClearBalance))) "
                     ElseIf mOverdue = 2 Then
-                        str2 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) > '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) > abs(b.ClearBalance))) "
+                        str2 = "and ( ((select top 1 renewaldate from  LimitAccount where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9) >= '" & GetDateStringForSQL(mWorkingDate, False) & "' ) and ((select  sum(DrawingPower) from limitaccount where  acno = a.acno and ISNULL(status,0)<>9 and isnull(todatint,0)=0) >= abs(b.ClearBalance))) "
                     End If
                 End If
                 sqlstring = "select b.DrInterestApplDate ,l.code as Grcode,a.BaseType, at.code,at.AlphaCode, a.acno,a.name,c1.ResAddress1,c1.ResAddress2," _
