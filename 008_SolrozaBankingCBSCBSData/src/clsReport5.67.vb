@@ -58,7 +58,7 @@ Partial Public Class clsReport5
             End If
 
             sSqlTmpQuery = ""
-            StEntryDate = Stdate
+            StEntryDate = DateSerial(Stdate.Year, Stdate.Month, 1)
 
             SqlStr = New StringBuilder
             sSqlSearch = New StringBuilder ' in this table search criteria of transaction will be saved first for all trnmonth table,
@@ -149,7 +149,9 @@ Partial Public Class clsReport5
 
                 strTableName = GetTrnMonthTableName(StMonthDate, False)
 
-                If strExcludeDailyTransactions = False Then
+                ' A working date on the 1st maps to DailyTransactions here too; the daily block above
+                ' has read it already (sSqlTmpQuery), so it is not added a second time.
+                If strExcludeDailyTransactions = False AndAlso strTableName <> sSqlTmpQuery Then
                     SqlStr.Append(" select BranchCode, TransactionCode, TrnDate, TDBatchNumber, CurrencyCode, Acno, " &
                     "Amount, CrDr, AcType, Operator, Supervisor,vouchertype,VoucherTakenFrom, status, authorised from " &
                    strTableName & " where status = 0 and authorised=1 " &
