@@ -258,6 +258,10 @@ Partial Public Class clsReport4
         Catch ex As Exception
             ' Any error is wrapped with this method name and g_modName, then thrown again.
             Throw basGen.LANVOVEXError(ex, "GetClosedLoanAdvLimitAbove5Lakh", g_modName, True)
+        Finally
+            ' On Oracle the turnover table of report 80081 is a real table, so it is dropped on
+            ' every exit, an error included.
+            If DBType = DataBaseTypeEnum.Oracle AndAlso mTrnYear <> "" Then DropTableExist(mTrnYear, True)
         End Try
     End Function
 #End Region
