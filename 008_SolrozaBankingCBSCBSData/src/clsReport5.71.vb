@@ -62,12 +62,12 @@ Partial Public Class clsReport5
         Try
             'used to create table temp-table for NRBPLandBL
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                ' The suffix is made of day, month, two-digit year, 12-hour hour, minutes and
-                ' seconds. Names are therefore distinct only to the second, and an hour in the
-                ' morning and the same hour in the afternoon give the same suffix.
-                sTmpTable = "NRBPLandBL" & Now.ToString("ddMMyyhhmmss")
-                strCurrTable = "Curr" & Now.ToString("ddMMyyhhmmss")
-                strCurrPreYearDtmTable = "CurrPreYearDt" & Now.ToString("ddMMyyhhmmss")
+                ' The suffix joins the time with a random part, so each call works on its own
+                ' set of tables.
+                Dim tmpSuffix As String = Now.ToString("HHmmss") & Guid.NewGuid.ToString("N").Substring(0, 10)
+                sTmpTable = "NRBPLandBL" & tmpSuffix
+                strCurrTable = "Curr" & tmpSuffix
+                strCurrPreYearDtmTable = "CurrPreYearDt" & tmpSuffix
             Else
                 ' The '#' prefix marks these as temporary tables on the non-Oracle path.
                 sTmpTable = "#NRBPLandBL" & Now.ToString("ddMMyyhhmmss")
@@ -443,7 +443,7 @@ Partial Public Class clsReport5
                         sSQL.Append(" select * into #tmpbalAuditedDate from balances b inner join glheadfinalmapping f  on b.acno =f.glacno where branchcode =" & pBrCode)
                         sSQL.Append(" and trndate >='" & GetDateStringForSQL(dtAuditedDate, False) & "'; ")
 
-                        sSQL.Append(" Select 3 as Reporttype,Clearbalance=isnull((select closingbalance from #tmpbalFromDate where acno=f.glacno and branchcode=" & pBrCode & " and trndate='" & GetDateStringForSQL(CDate(pFDate), False) & "'), ")
+                        sSQL.Append(" Select " & mReportOption & " as Reporttype,Clearbalance=isnull((select closingbalance from #tmpbalFromDate where acno=f.glacno and branchcode=" & pBrCode & " and trndate='" & GetDateStringForSQL(CDate(pFDate), False) & "'), ")
                         sSQL.Append(" isnull((select top 1 openingbalance from #tmpbalFromDate where acno=f.glacno  and branchcode=" & pBrCode & " and trndate>'" & GetDateStringForSQL(CDate(pFDate), False) & "' order by trndate), ")
                         sSQL.Append(" (select  openingbalance from accounts where acno=f.glacno and branchcode=" & pBrCode & "))), ")
                         sSQL.Append(" closingbalance=isnull((select closingbalance from #tmpbalPreviousDate where acno=f.glacno and branchcode=" & pBrCode & " and trndate='" & GetDateStringForSQL(dtPrYearDate, False) & "'), ")
@@ -499,9 +499,9 @@ Partial Public Class clsReport5
             If pGLPL = EnumClass.Statement.ProfitLoss Then
                 ' to get the foreign currency
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    strQuery = "update " & sTmpTable & " t set (ClosingBalance,ClearBalance)=(select T.ClosingBalance * D.NotRate, " & _
-                                "T.ClearBalance * C.NotRate  From " & sTmpTable & " T, Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
-                                "Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
+                    strQuery = "update " & sTmpTable & " t set (ClosingBalance,ClearBalance)=(select t.ClosingBalance * D.NotRate, " & _
+                                "t.ClearBalance * C.NotRate  From Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
+                                "Where t.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
                                 " where t.acno in (select t.acno from  " & sTmpTable & " T, Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
                                 " Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) "
 
@@ -537,9 +537,9 @@ Partial Public Class clsReport5
             Else
                 ' to get the foreign currency
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    strQuery = "update " & sTmpTable & " t set (ClosingBalance,ClearBalance)=(select T.ClosingBalance * D.NotRate, " & _
-                                "T.ClearBalance * C.NotRate  From " & sTmpTable & " T, Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
-                                "Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
+                    strQuery = "update " & sTmpTable & " t set (ClosingBalance,ClearBalance)=(select t.ClosingBalance * D.NotRate, " & _
+                                "t.ClearBalance * C.NotRate  From Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
+                                "Where t.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) " & _
                                 " where t.acno in (select t.acno from  " & sTmpTable & " T, Accounts A, " & strCurrTable & " C," & strCurrPreYearDtmTable & " D " & _
                                 " Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = D.Code) "
 
