@@ -50,8 +50,8 @@ Partial Public Class clsReport4
             ' are read from the first row only, including the weights and value of that row's
             ' security.
             strSQL.Append("  ,securitydata s,goldbagmaster g")
-            strSQL.Append(" inner join (SELECT b1.Code,isnull(b1.descr,b2.descr) as descr,b1.BullionType FROM BullionTypeMst b1 left" _
-                          & " outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b1.LangId)='" & langId & "' where UPPER(b2.LangId)='EN-US') B on " _
+            strSQL.Append(" inner join (SELECT b1.Code,isnull(b2.descr,b1.descr) as descr,b1.BullionType FROM BullionTypeMst b1 left" _
+                          & " outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b2.LangId)='" & langId & "' where UPPER(b1.LangId)='EN-US') B on " _
                           & "g.itemCode=B.Code  ")
 
             strSQL.Append(" where la.acno=" & acNo & "  and LA.Status = 0 and LA.Acno = S.acno and s.acno = g.acno ")
