@@ -76,12 +76,12 @@ Public Class dInsuranceDetails
             ' UPPER(LangId) below.
             lngId = String.Concat(cultureinfo.TextInfo.CultureName, "").Trim().ToUpper()
             ' The item name comes from the BullionTypeMst row in the current UI culture and falls
-            ' back to the EN-US description when that is null. The WHERE on b2 means a code is
-            ' listed only if it has rows in both the current culture and EN-US.
+            ' back to the EN-US description when there is none. The EN-US rows form the base, so
+            ' every code that has an EN-US row is listed.
             sSql = "Select BranchCode,AcNo, SecurityNo,BagNo,SrNo,ItemCode,Qty,Weight,grossWeight,Status,B.Descr ItemName  " & _
                     "from GoldBagMaster g inner join " & _
-                    "(SELECT b1.Code," & GetIsNullForSQL() & "(b1.dESCR,b2.descr) as descr,b1.BullionType " & _
-                    "FROM BullionTypeMst b1 left outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b1.LangId)='" & lngId & "' where  UPPER(b2.LangId)='EN-US') B " & _
+                    "(SELECT b1.Code," & GetIsNullForSQL() & "(b2.dESCR,b1.descr) as descr,b1.BullionType " & _
+                    "FROM BullionTypeMst b1 left outer join BullionTypeMst b2 on b1.Code = b2.Code and UPPER(b2.LangId)='" & lngId & "' where  UPPER(b1.LangId)='EN-US') B " & _
                     "on g.itemCode=B.Code  " & _
                     " Where Acno=" & acno & " And SecurityNo=" & securityNo & " And BagNo=" & bagNo & " and " & GetIsNullForSQL() & "(Status,0) <> 9 "
             ' An srNo of 0 or less returns every item in the bag. A positive value narrows the
