@@ -1474,7 +1474,7 @@ ExitProcedure:
                         ' it.
                         If DBType = DataBaseTypeEnum.oracle Then
                             str = " Select RemBrCode , BranchCode ,CancelRefDAte,TrnDate, BeneficiaryName , ReferenceNumber ,Amount ,Status ,RemitterName ," & _
-                                    "   Trndate-to_date('" & GetDateStringForSQL(mOutStDate) & "') as AgingDays ,sendtogateway ,currencyCode " & _
+                                    "   to_date('" & GetDateStringForSQL(mOutStDate) & "')-Trndate as AgingDays ,sendtogateway ,currencyCode " & _
                                     "       from pointertransactions where (NVL(Status,0)=0  or (Status = 1 and RefdailyDate > '" & GetDateStringForSQL(mOutStDate) & "' ))  and CancelRefDAte is Null and  Trndate <='" & GetDateStringForSQL(mOutStDate) & "'  "
                             str &= mBrCode & " and Acno =  " & intAcNameCode & ""
                         Else
