@@ -346,7 +346,10 @@ Partial Public Class clsReport5
                                         " ,accounts s, accounttype p,transactiontype t " & _
                                         " where a.acno = s.acno and p.currencyCode = s.CurrencyCode" & _
                                         " and  p.code = s.actype and t.code = a.type and " & mstrUserList & " and " & _
-                                      " " & mStrCriteria & " and h.type in " & mClgTypeStr
+                                      " " & mStrCriteria
+                            If mClgTypeStr <> "" Then
+                                mQry4 = mQry4 & " and h.type in " & mClgTypeStr
+                            End If
 
 
                             If TrnType = 1 Then
@@ -553,7 +556,10 @@ Partial Public Class clsReport5
                 ElseIf BookingCreditNormal = 2 Then
                     StrTitle = StrTitle & " (Normal-Posted) "
 
-                    mTrnCriteria = mTrnCriteria & " and " & isNull & "(a.status,0)=2 and a.ClgType in " & ClgTypeCond & "  "
+                    mTrnCriteria = mTrnCriteria & " and " & isNull & "(a.status,0)=2 "
+                    If ClgTypeCond <> "" Then
+                        mTrnCriteria = mTrnCriteria & " and a.ClgType in " & ClgTypeCond & "  "
+                    End If
                 End If
 
                 ' mintClgType values 1 to 6 name the clearing in the title; other values add
