@@ -41,7 +41,7 @@ Partial Public Class clsReport5
         Dim mClgtypes As String
         Dim StrTitle As String
 
-        Dim ClgTypeCond As String
+        Dim ClgTypeCond As String = ""
 
         Dim Str As String
         Dim subStr As String
@@ -971,9 +971,7 @@ Partial Public Class clsReport5
                 srtsystemUser_Name = ""
                 Str1 = ""
 
-                If BookingCreditNormal = 1 Or BookingCreditNormal = 2 Then
-                    srtsystemUser = Replace(srtsystemUser, "a.clgtype", "a.type")
-                Else
+                If BookingCreditNormal <> 1 And BookingCreditNormal <> 2 Then
                     srtsystemUser = Replace(srtsystemUser, "a.clgtype", "g.type")
                 End If
 
@@ -1000,7 +998,7 @@ Partial Public Class clsReport5
                     MultipleVouchers = OpenDataTable(srtsystemUser, "", False)
                 End If
 
-                AddToLog("GetCreditClearing-Summ", Str)
+                AddToLog("GetCreditClearing-Summ", srtsystemUser)
                 Try
                     RetObj.m_Report.Subreports("RecordwiseSummaryA4").Database.Tables(0).SetDataSource(MultipleVouchers)
                 Catch ex As Exception
