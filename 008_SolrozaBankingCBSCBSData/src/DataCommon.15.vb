@@ -379,7 +379,7 @@ Partial Public Class DataCommon
             ' the first half.
             strQry.AppendLine("					SET @strUnion = @strUnion + ' LEFT OUTER JOIN trnclgdetails h ON a.auto=h.auto AND a.trndate=h.trndate AND a.branchcode=h.branchcode    ")
             strQry.AppendLine("                     ,accounts s, accounttype p,transactiontype t   ")
-            strQry.AppendLine("                     where a.acno = s.acno and p.currencyCode = s.CurrencyCode and  p.code = s.actype and t.code = a.type and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' + @mCuCond + ' and h.type in ' + @mClgCond  ")
+            strQry.AppendLine("                     where a.acno = s.acno and p.currencyCode = s.CurrencyCode and  p.code = s.actype and t.code = a.type and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' + @mCuCond + CASE WHEN @mClgCond <> '' THEN ' and h.type in ' + @mClgCond ELSE '' END  ")
             strQry.AppendLine("                       ")
             strQry.AppendLine("                    IF @TrnType = 1  ")
             strQry.AppendLine("                    BEGIN  ")
@@ -521,8 +521,8 @@ Partial Public Class DataCommon
             strQry.AppendLine("		ELSE   ")
             strQry.AppendLine("		BEGIN   ")
             ' Status per mode: Clearing keeps status 3 and Book keeps status 0, each within the
-            ' date range. Normal keeps status 2 and filters on the clearing-type list instead of
-            ' dates. A NULL status counts as 0.
+            ' date range. Normal keeps status 2 and filters on the clearing-type list, when one is
+            ' given, instead of dates. A NULL status counts as 0.
             strQry.AppendLine("			IF @BookingCreditNormal = 3--Clearing   ")
             strQry.AppendLine("			BEGIN   ")
             strQry.AppendLine("				SET @mCond = @mCond + ' and IsNull(a.status,0)=3 and a.trndate >=''' + @strmSMonth + ''' and  a.trndate<=''' + @strmEMonth + ''''   ")
@@ -533,7 +533,7 @@ Partial Public Class DataCommon
             strQry.AppendLine("			END   ")
             strQry.AppendLine("			ELSE IF @BookingCreditNormal = 2--Normal   ")
             strQry.AppendLine("			BEGIN   ")
-            strQry.AppendLine("				SET @mCond = @mCond + ' and IsNull(a.status,0)=2 and a.ClgType in ' + @CLgTYPE   ")
+            strQry.AppendLine("				SET @mCond = @mCond + ' and IsNull(a.status,0)=2 ' + CASE WHEN @CLgTYPE <> '' THEN ' and a.ClgType in ' + @CLgTYPE ELSE '' END   ")
             strQry.AppendLine("			END   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("		   ")
@@ -901,14 +901,11 @@ Partial Public Class DataCommon
             strQry.AppendLine("			--SET @tmpStr = @tmpStr + ' group by t.name,a.currencyCode order by a.CurrencyCOde '   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("		   ")
-            strQry.AppendLine("		IF @BookingCreditNormal = 1 OR @BookingCreditNormal = 2 --Book Or Normal   ")
+            strQry.AppendLine("		IF @BookingCreditNormal <> 1 AND @BookingCreditNormal <> 2 --Neither Book nor Normal   ")
             strQry.AppendLine("		BEGIN   ")
             ' This Replace runs on the finished string, so every a.clgtype reference in it
-            ' changes, whatever step added it.
-            strQry.AppendLine("			SET @tmpStr = Replace(@tmpStr, 'a.clgtype', 'a.type')   ")
-            strQry.AppendLine("		END   ")
-            strQry.AppendLine("		ELSE   ")
-            strQry.AppendLine("		BEGIN   ")
+            ' changes, whatever step added it. Book and Normal read clearingtransactions, whose
+            ' clgtype stays as the second result set has it.
             strQry.AppendLine("			SET @tmpStr = Replace(@tmpStr, 'a.clgtype', 'g.type')   ")
             strQry.AppendLine("		END   ")
             strQry.AppendLine("		   ")
