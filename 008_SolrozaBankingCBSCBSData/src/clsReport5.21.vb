@@ -74,7 +74,11 @@ Partial Public Class clsReport5
                         strTmpTrnFrom = "TmpTrnScBr" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                         Call DropTableExist(strTmpTrnFrom, True)
                         strTmpFromSqlstring = " Create Table " & strTmpTrnFrom & " AS "
-                        strTableName = GetTrnMonthTableName(mSDate, True)
+                        If mSDate.Month = mEDate.Month AndAlso mSDate.Year = mEDate.Year Then
+                            strTableName = GetTrnMonthTableName(mSDate, True)
+                        Else
+                            strTableName = "MonthlyTrnView"
+                        End If
                     Else
                         ' The "#" prefix makes this a session-local SQL Server temp table, filled
                         ' by SELECT ... INTO.
@@ -112,7 +116,7 @@ Partial Public Class clsReport5
                             strTrans.Append(" and a.VoucherTakenFrom in (191,192 ) ")
                         End If
                     End If
-                    strTrans.Append(" and a.Currencyamount>=" & mSAmt & " and a.Currencyamount<=" & mEAmt & " and a.auto>=" & mSRec & " and a.auto<=" & mERec & " " & strCrCurrency & " and a.acno between " & mSacno & " and " & mEacno)
+                    strTrans.Append(" and a.Currencyamount>=" & mSAmt & " and a.Currencyamount<=" & mEAmt & " and a.auto>=" & mSRec & " and a.auto<=" & mERec & " and " & strCrCurrency & " and a.acno between " & mSacno & " and " & mEacno)
                     If mRepind = 1 Then '--Receipts
                         strTrans.Append(" and a.vouchertype <> " & 1038 & " AND A.Crdr=1 ")
                     ElseIf mRepind = 3 Then '--Credit Clearing
@@ -173,7 +177,7 @@ Partial Public Class clsReport5
                 strItem.Length = 0
                 ' mDetail and mAccountwise are emitted as constant columns so the report layout
                 ' can read them per row.
-                strItem.Append("select " & mDetail & " as SummaryDetail," & mAccountwise & " as ACTrn,a.TrnDate,a.branchcode,a.acno as acn, a.actype as atype,p.basetype, a.actype as atype,p.alphacode as alpha, am.name, t.name as tname,a.tokenid,a.scrollid,")
+                strItem.Append("select " & mDetail & " as SummaryDetail," & mAccountwise & " as ACTrn,a.TrnDate,a.branchcode,a.acno as acn, a.actype as atype,p.basetype,p.alphacode as alpha, am.name, t.name as tname,a.tokenid,a.scrollid,")
                 strItem.Append("a.auto as autono,a.vouchernumber,a.particulars,a.chequenumber,a.chequedate,")
                 If DeptStatus = 1 Then
                     strItem.Append(" " & DeptStatus & " as DepartmentStatus," & DeptSelection & " as DepartmentSelection,BrnDept.code as DeptCode,BrnDept.descr as DeptName, ")
@@ -189,7 +193,7 @@ Partial Public Class clsReport5
 
                 If DeptStatus = 1 Then
                     ' U1 ties each row's operator to a department through userdeptcode.
-                    strItem.Append(", branchdepartments BrnDept,users as U1")
+                    strItem.Append(", branchdepartments BrnDept,users U1")
                 End If
                 strItem.Append(" where am.actype = p.code and Upper(p.CurrencyCode) = Upper(am.CurrencyCode) and a.acno =am.acno and t.code = a.type " & _
                 " and a.auto = tr.auto and a.acno = tr.acno and a.trndate = tr.trndate  and a.branchcode = tr.branchcode" & _
@@ -323,13 +327,13 @@ Partial Public Class clsReport5
                 End If
                 StrSql1.Append(" from " & strTmpTrn & " a, accounts am,accounttype p,transactiontype t,trnclgdetails at  ")
                 If DeptStatus = 1 Then
-                    StrSql1.Append(", branchdepartments BrnDept,users as U1 ")
+                    StrSql1.Append(", branchdepartments BrnDept,users U1 ")
                 End If
                 ' Account types up to 2 must also match the row's currency to their account type.
                 ' Types above 2 match on code alone.
                 StrSql1.Append(" where am.actype = p.code and Upper(am.currencycode) = Upper(p.currencycode) and ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and Upper(a.currencycode)=Upper(p.currencycode)))and " & _
                       " am.acno = a.acno and t.code = a.type " & _
-                      " and a.type<26 and a.auto=at.auto and a.trndate=at.trndate and a.branchcode=at.branchcode " & _
+                      " and a.type<26 and a.auto=at.auto and a.acno=at.acno and a.trndate=at.trndate and a.branchcode=at.branchcode " & _
                       " and a.type>0 and a.operator between " & Fromuser & " and " & touser & " " & StrSql)
                 If TrnType = 1 Then
                     StrSql1.Append(" and  " & GetIsNullForSQL() & "(a.SystemGenerated,0) <>1 ")
@@ -394,11 +398,11 @@ Partial Public Class clsReport5
                 ' it counts only entries that have a clearing detail.
                 StrSql1.Append(" from " & strTmpTrn & " a, accounts am,accounttype p,transactiontype t,trnclgdetails at  ")
                 If DeptStatus = 1 Then
-                    StrSql1.Append(", branchdepartments BrnDept,users as U1 ")
+                    StrSql1.Append(", branchdepartments BrnDept,users U1 ")
                 End If
                 StrSql1.Append(" where am.actype = p.code and Upper(am.currencycode) = Upper(p.currencycode) and ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and  Upper(a.currencycode)=Upper(p.currencycode)))and " & _
                       " am.acno = a.acno and t.code = a.type and a.type<26 and a.type>0 " & _
-                      " and a.auto=at.auto and a.trndate=at.trndate and a.branchcode=at.branchcode " & _
+                      " and a.auto=at.auto and a.acno=at.acno and a.trndate=at.trndate and a.branchcode=at.branchcode " & _
                       " and a.operator between " & Fromuser & " and " & touser & "" & StrSql)
                 If TrnType = 1 Then
                     StrSql1.Append(" and  " & GetIsNullForSQL() & "(a.SystemGenerated,0) <>1 ")
