@@ -506,7 +506,7 @@ Partial Public Class DataCommon
             ' Account types 2 and below also require the entry's currency to equal the account
             ' type's currency. Types above 2 match on code alone.
             strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' where am.actype = p.code and Upper(am.currencycode) = Upper(p.currencycode) and ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and Upper(a.currencycode)=Upper(p.currencycode))) and  am.acno = a.acno and t.code = a.type '  ")
-            strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' and a.auto=at.auto and a.trndate=at.trndate and a.branchcode=at.branchcode and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' + @mCond  ")
+            strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' and a.auto=at.auto and a.acno=at.acno and a.trndate=at.trndate and a.branchcode=at.branchcode and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' + @mCond  ")
             strSQL.AppendLine("		  ")
             strSQL.AppendLine("		IF @TrnType = 1  ")
             strSQL.AppendLine("		BEGIN  ")
@@ -579,7 +579,7 @@ Partial Public Class DataCommon
             strSQL.AppendLine("			SET @tmpStr = @tmpStr + ', branchdepartments BrnDept,users as U1'  ")
             strSQL.AppendLine("		END  ")
             strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' where am.actype = p.code and Upper(am.currencycode) = Upper(p.currencycode) and ((a.actype=p.code and a.actype>2) or (a.actype=p.code and a.actype<=2 and  Upper(a.currencycode)=Upper(p.currencycode))) '  ")
-            strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' and a.auto=at.auto and a.trndate=at.trndate and a.branchcode=at.branchcode and am.acno = a.acno and t.code = a.type and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' +  @mCond  ")
+            strSQL.AppendLine("		SET @tmpStr = @tmpStr + ' and a.auto=at.auto and a.acno=at.acno and a.trndate=at.trndate and a.branchcode=at.branchcode and am.acno = a.acno and t.code = a.type and a.operator between ' + CAST(@Fromuser AS VARCHAR) + ' and ' + CAST(@touser AS VARCHAR) + ' ' +  @mCond  ")
             strSQL.AppendLine("		  ")
             strSQL.AppendLine("		If @TrnType = 1   ")
             strSQL.AppendLine("		BEGIN  ")
