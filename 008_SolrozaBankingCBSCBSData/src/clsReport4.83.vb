@@ -271,6 +271,11 @@ Partial Public Class clsReport4
                 End If
             End If
 
+            If String.IsNullOrEmpty(mSQL) Then
+                blnData = False
+                Return Nothing
+            End If
+
             ' The query is logged before it runs, so a failing statement is still recorded.
             AddToLog("GetInspectionReport", mSQL)
             dt = OpenDataTable(mSQL, "", True)
