@@ -200,7 +200,7 @@ Partial Public Class clsReport5
                     ' Paid drafts are matched to ddpaid by branch, account, alpha code and
                     ' instrument number. The range is tested on g.paidDate. The earlier part reads
                     ' monthlytransactions directly, not ViewName.
-                    If CDate(mvarStDate) < mWorkingDate Then
+                    If CDate(mvarStDate) <= mWorkingDate Then
                         QueryStr.Length = 0
                         QueryStr.Append("select a.auto,f.instrumentalpha,f.instrumentnumber as instrumentnumber, " & " a.chequedate as IssueDt,g.paiddate as PDt,f.rembranchcode as BrCode," & "f.branchcode,  f.protectionnumber as ProtNo,(a.CurrencyAmount)as Amount,a.crdr, A.Particulars,f.favouring, " & " u1.alphacode as oprName, u2.alphacode as supname,a.CurrencyCode  from monthlytransactions a, trnremitdetails f,ddpaid g, users u1,users u2 " & _
                          " Where a.Auto = f.Auto And a.TrnDate = f.TrnDate And a.branchcode = f.branchcode " & _
@@ -211,8 +211,9 @@ Partial Public Class clsReport5
                          GetIsNullForSQL() & "(a.status,0) =0  and g.paidDate Between '" & GetDateStringForSQL(CDate(mvarStDate), False) & _
                          "' and '" & GetDateStringForSQL(CDate(mvarEnDate), False) & "' and f.subtrcode ='DD' and a.vouchertype =" & VoucherTypesEnum.Remittance & BrSpl & AcSPL & Amtspl)
                     End If
-                    ' This uses the same monthly/daily joining rule as the issue scroll.
-                    If CDate(mvarStDate) <> mWorkingDate And CDate(mvarEnDate) = mWorkingDate Then
+                    ' The join is added when both the monthly part and the daily part below are
+                    ' emitted.
+                    If CDate(mvarStDate) <= mWorkingDate And (CDate(mvarStDate) = mWorkingDate Or CDate(mvarEnDate) = mWorkingDate) Then
                         QueryStr.Append(" Union All ")
                     End If
                     If CDate(mvarStDate) = mWorkingDate Or CDate(mvarEnDate) = mWorkingDate Then
