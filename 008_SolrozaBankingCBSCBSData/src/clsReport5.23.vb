@@ -41,7 +41,7 @@ Partial Public Class clsReport5
         Dim mClgtypes As String
         Dim StrTitle As String
 
-        Dim ClgTypeCond As String
+        Dim ClgTypeCond As String = ""
 
         Dim Str As String
         Dim subStr As String
@@ -346,7 +346,10 @@ Partial Public Class clsReport5
                                         " ,accounts s, accounttype p,transactiontype t " & _
                                         " where a.acno = s.acno and p.currencyCode = s.CurrencyCode" & _
                                         " and  p.code = s.actype and t.code = a.type and " & mstrUserList & " and " & _
-                                      " " & mStrCriteria & " and h.type in " & mClgTypeStr
+                                      " " & mStrCriteria
+                            If mClgTypeStr <> "" Then
+                                mQry4 = mQry4 & " and h.type in " & mClgTypeStr
+                            End If
 
 
                             If TrnType = 1 Then
@@ -553,7 +556,10 @@ Partial Public Class clsReport5
                 ElseIf BookingCreditNormal = 2 Then
                     StrTitle = StrTitle & " (Normal-Posted) "
 
-                    mTrnCriteria = mTrnCriteria & " and " & isNull & "(a.status,0)=2 and a.ClgType in " & ClgTypeCond & "  "
+                    mTrnCriteria = mTrnCriteria & " and " & isNull & "(a.status,0)=2 "
+                    If ClgTypeCond <> "" Then
+                        mTrnCriteria = mTrnCriteria & " and a.ClgType in " & ClgTypeCond & "  "
+                    End If
                 End If
 
                 ' mintClgType values 1 to 6 name the clearing in the title; other values add
@@ -965,9 +971,7 @@ Partial Public Class clsReport5
                 srtsystemUser_Name = ""
                 Str1 = ""
 
-                If BookingCreditNormal = 1 Or BookingCreditNormal = 2 Then
-                    srtsystemUser = Replace(srtsystemUser, "a.clgtype", "a.type")
-                Else
+                If BookingCreditNormal <> 1 And BookingCreditNormal <> 2 Then
                     srtsystemUser = Replace(srtsystemUser, "a.clgtype", "g.type")
                 End If
 
@@ -994,7 +998,7 @@ Partial Public Class clsReport5
                     MultipleVouchers = OpenDataTable(srtsystemUser, "", False)
                 End If
 
-                AddToLog("GetCreditClearing-Summ", Str)
+                AddToLog("GetCreditClearing-Summ", srtsystemUser)
                 Try
                     RetObj.m_Report.Subreports("RecordwiseSummaryA4").Database.Tables(0).SetDataSource(MultipleVouchers)
                 Catch ex As Exception
