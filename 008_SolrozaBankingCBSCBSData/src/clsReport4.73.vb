@@ -75,12 +75,10 @@ Partial Public Class clsReport4
 
     Public Function GetCustGroupBalRep(ByRef blnData As Boolean, ByVal CustomerNo As Long, ByVal mworkingdate As Date, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim _Report As New clsCallReport
-        Dim tblCust As New DataTable
         Dim tblCurrent As DataTable
         Dim tblSaving As DataTable
         Dim tblLoan As DataTable
         Dim tblTermDep As DataTable
-        Dim row As DataRow
         Dim CustomerDA As New dCustomer
         Try
             ' On this path blnData keeps whatever value the caller passed in.
@@ -89,12 +87,7 @@ Partial Public Class clsReport4
                 Exit Function
             End If
 
-            tblCust.Columns.Add("CustomerNumber", GetType(String))
             tblSaving = CustomerDA.GroupBalances(CustomerNo, TypeOfProductEnum.Saving)
-            ' Appends a row carrying only the customer number to the customer table.
-            row = tblCust.NewRow
-            row("CustomerNumber") = CustomerNo
-            tblCust.Rows.Add(row)
 
             ' The main report and the CustGroupBal_Saving subreport are both bound to tblSaving.
             _Report.m_Report.Database.Tables(0).SetDataSource(tblSaving)
@@ -143,8 +136,6 @@ Partial Public Class clsReport4
             tblTermDep = Nothing
             tblSaving = Nothing
             tblCurrent = Nothing
-            tblCust = Nothing
-            row = Nothing
             CustomerDA = Nothing
         End Try
     End Function
