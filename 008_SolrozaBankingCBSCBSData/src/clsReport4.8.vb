@@ -166,17 +166,15 @@ Exitproc:
                     tmpExcemption = "#TmpFDTDSCerti" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
                 End If
 
+                ' ExcessIntDebit picks up reversal entries by their particulars text. It is
+                ' subtracted from amount in the main query, and a null counts as zero. For
+                ' example, amount 1200 and ExcessIntDebit 200 report 1000.
+                Dim mMonthSelect As String = "select m.branchcode,m.acno,m.depositnumber,SUM(m.amount) as amount, " & _
+                               "(select sum(amount) from  MonthlyTrnView m1 where m1.acno=m.acno and m1.depositnumber=m.DepositNumber and m1.auto>0 and  (m1.particulars like '%Int Rev to PL%' or m1.particulars like '%Reversal of Excess Interest%') and m1.CrDr>4 and (m1.status=0 or m1.status is null) and m1.authorised=1  and m1.trndate between  '" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "' and '" & mvarEnDate.ToString(SQLDATEFORMAT(False)) & "' and  m1.vouchertype <> 75) as ExcessIntDebit "
                 If DBType = 1 Then
-                    ' ExcessIntDebit picks up reversal entries by their particulars text. It is
-                    ' subtracted from amount in the main query, and a null counts as zero. For
-                    ' example, amount 1200 and ExcessIntDebit 200 report 1000.
-                    sqlstrTmp.Append(" select m.branchcode,m.acno,m.depositnumber,SUM(m.amount) as amount, " & _
-                               "(select sum(amount) from  MonthlyTrnView m1 where m1.acno=m.acno and m1.depositnumber=m.DepositNumber and m1.auto>0 and  (m1.particulars like '%Int Rev to PL%' or m1.particulars like '%Reversal of Excess Interest%') and m1.CrDr>4 and (m1.status=0 or m1.status is null) and m1.authorised=1  and m1.trndate between  '" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "' and '" & mvarEnDate.ToString(SQLDATEFORMAT(False)) & "' and  m1.vouchertype <> 75) as ExcessIntDebit " & _
-                               " into " & tmpExcemption & " from MonthlyTrnView m, Accounts A, AccountType at ")
+                    sqlstrTmp.Append(" " & mMonthSelect & " into " & tmpExcemption & " from MonthlyTrnView m, Accounts A, AccountType at ")
                 Else
-                    sqlstrTmp.Append(" Create Table " & tmpExcemption & " as select m.branchcode,m.acno,m.depositnumber,SUM(m.amount) as amount, " & _
-                               "(select sum(amount) from  MonthlyTrnView m1 where m1.acno=m.acno and m1.depositnumber=m.DepositNumber and m1.auto>0 and  (m1.particulars like '%Int Rev to PL%' or m1.particulars like '%Reversal of Excess Interest%') and m1.CrDr>4 and (m1.status=0 or m1.status is null) and m1.authorised=1  and m1.trndate between  '" & mvarStDate.ToString(SQLDATEFORMAT(False)) & "' and '" & mvarEnDate.ToString(SQLDATEFORMAT(False)) & "' and  m1.vouchertype <> 75) as ExcessIntDebit " & _
-                               " from MonthlyTrnView m, Accounts A, AccountType at ")
+                    sqlstrTmp.Append(" Create Table " & tmpExcemption & " as " & mMonthSelect & " from MonthlyTrnView m, Accounts A, AccountType at ")
                 End If
 
                 ' The same filter is repeated for dailytransactions below. Keep the two identical
