@@ -119,9 +119,6 @@ Partial Public Class clsReport4
                 Catch ex As Exception
                 End Try
             End With
-' Reaching here, blnData is True and the report object is returned as it
-' stands.
-Exitproc:
             blnData = True
             Return mobjReport.m_Report
         Catch ex As Exception
