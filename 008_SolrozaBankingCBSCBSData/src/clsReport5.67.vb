@@ -143,11 +143,9 @@ Partial Public Class clsReport5
                 bytCur = bytCur + 1
             End If
             While EnDate >= StEntryDate
-                ' The month table is chosen from the first day of StEntryDate's month, but each
-                ' month's select still filters on the whole Stdate to EnDate range.
-                Dim StMonthDate As Date = CDate(DateSerial(StEntryDate.Year, StEntryDate.Month, 1))
-
-                strTableName = GetTrnMonthTableName(StMonthDate, False)
+                ' StEntryDate is always the first day of a month, but each month's select still
+                ' filters on the whole Stdate to EnDate range.
+                strTableName = GetTrnMonthTableName(StEntryDate, False)
 
                 ' A working date on the 1st maps to DailyTransactions here too; the daily block above
                 ' has read it already (sSqlTmpQuery), so it is not added a second time.
