@@ -341,17 +341,17 @@ Partial Public Class clsReport4
             Catch ex As Exception
 
             End Try
-            ' The Finally block relies on this flag to decide whether the report is kept.
+            ' The Finally block keeps the report only once it is the return value.
             blndata = True 'set the value here
             GetInWardReturn = objReplib1.m_Report
         Catch ex As Exception 'exception handling is done here
             Throw LANVOVEXError(ex, "GetInWardReturn", g_modName, True) 'error log function is called here
         Finally 'finally block
-            ' A false blndata or an unset return value here means either the result was empty or an
-            ' exception struck before success, so the report document is released rather than
-            ' left open. Close sits in its own Try so that Dispose still runs if Close fails, and
-            ' m_Report is cleared so the disposed document is not handed out again.
-            If blndata = False OrElse GetInWardReturn Is Nothing Then
+            ' An unset return value here means either the result was empty or an exception struck
+            ' before success (blndata is only False on those paths), so the report document is
+            ' released rather than left open. Close sits in its own Try so that Dispose still runs
+            ' if Close fails, and m_Report is cleared so the disposed document is not handed out again.
+            If GetInWardReturn Is Nothing Then
                 If Not objReplib1.m_Report Is Nothing Then
                     Try 'try block is started for error handling
                         objReplib1.m_Report.Close() 'report close
