@@ -29,6 +29,7 @@ Partial Public Class clsReport4
         Dim i As Integer
         Dim J As Integer
         Dim mStrTrnMonth As String
+        Dim mRDCredit As String
         Dim DataTable As New System.Data.DataTable
         Dim mclsCallReport As clsCallReport = New clsCallReport
         Dim mSQLFinal As String
@@ -93,6 +94,14 @@ Partial Public Class clsReport4
                         mStrTrnMonth = "Monthlytransactions"
                     End If
                     If mIsRD = True Then
+                        ' Every row below subtracts the same per-deposit credits: month-table rows
+                        ' after the report date plus all dailytransactions rows.
+                        mRDCredit = " left outer join (select Acno,DepositNumber,sum(TrnAmt) as TrnAmt from " & _
+                                    " (select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from " & mStrTrnMonth & " where crdr <4 and trndate >'" & GetDateStringForSQL(mStDate, False) & "' and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1" & _
+                                    " group by acno,DepositNumber " & _
+                                    "  union all " & _
+                                    "select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from dailytransactions   where crdr <4  and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 group by acno,DepositNumber ) " & _
+                                    " u group by Acno,DepositNumber ) l  on d.acno =l.acno and d.depositnumber =l.depositnumber "
 
                         For i = 0 To 5
                             J = CLng(mSlabs(i))
@@ -103,37 +112,19 @@ Partial Public Class clsReport4
                                     ' 2000 posted since, the row shows 8000. Month-table rows are
                                     ' limited to trndate after the report date, while
                                     ' dailytransactions rows are taken with no date filter.
-                                    SQL = SQL & " select ' > 0 ' as heading,count(*) TotalRec,sum(depositamount) - " & GetIsNullForSQL() & "(sum(l.TrnAmt),0) TotalAmt from depositmaster d " & _
-                                          " left outer join (select Acno,DepositNumber,sum(TrnAmt) as TrnAmt from " & _
-                                          " (select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from " & mStrTrnMonth & " where crdr <4 and trndate >'" & GetDateStringForSQL(mStDate, False) & "' and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 " & _
-                                          " group by acno,DepositNumber " & _
-                                          "  union all " & _
-                                          "select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from dailytransactions   where crdr <4  and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 group by acno,DepositNumber ) " & _
-                                          " u group by Acno,DepositNumber ) l  on d.acno =l.acno and d.depositnumber =l.depositnumber " & _
+                                    SQL = SQL & " select ' > 0 ' as heading,count(*) TotalRec,sum(depositamount) - " & GetIsNullForSQL() & "(sum(l.TrnAmt),0) TotalAmt from depositmaster d " & mRDCredit & _
                                           " where scheme in (" & mSelAcID & " )  and (" & GetIsNullForSQL() & "(status,0) <> 9  or (" & GetIsNullForSQL() & "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(mStDate, False) & "')) ) " & _
                                           " and depositamount > 0  and depositdate <='" & GetDateStringForSQL(mStDate, False) & "' and (" & GetIsNullForSQL() & "(status,0) <> 3  or (" & GetIsNullForSQL() & "(status,0)=3 and renewaldate <='" & GetDateStringForSQL(mStDate, False) & "')) and " & GetIsNullForSQL() & "(perioddays,0) + (" & GetIsNullForSQL() & "(periodmonth,0) * 30) > =0  and scheme not in(select code from accounttype where basetype = 6 and IsOpenEndedFD = 1)"
                                 End If
                                 Exit For
                             ElseIf i = 0 Then
                                 SQL = "select '0 To " & J & "' as heading,count(*) TotalRec ,sum(depositamount) - " & GetIsNullForSQL() & "(sum(l.TrnAmt),0) TotalAmt " & _
-                                      " from depositmaster d " & _
-                                      " left outer join (select Acno,DepositNumber,sum(TrnAmt) as TrnAmt from " & _
-                                      " (select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from " & mStrTrnMonth & " where crdr <4 and trndate >'" & GetDateStringForSQL(mStDate, False) & "' and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1" & _
-                                      " group by acno,DepositNumber " & _
-                                      "  union all " & _
-                                      "select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from dailytransactions   where crdr <4  and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 group by acno,DepositNumber ) " & _
-                                      " u group by Acno,DepositNumber ) l  on d.acno =l.acno and d.depositnumber =l.depositnumber " & _
+                                      " from depositmaster d " & mRDCredit & _
                                       " where scheme in (" & mSelAcID & " )  and (" & GetIsNullForSQL() & "(status,0) <> 9  or (" & GetIsNullForSQL() & "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(mStDate, False) & "')) ) " & _
                                       " and depositamount > 0 and depositdate <='" & GetDateStringForSQL(mStDate, False) & "' and (" & GetIsNullForSQL() & "(status,0) <> 3  or (" & GetIsNullForSQL() & "(status,0)=3 and renewaldate <='" & GetDateStringForSQL(mStDate, False) & "')) and scheme not in(select code from accounttype where basetype = 6 and IsOpenEndedFD = 1) and " & GetIsNullForSQL() & "(perioddays,0) + (" & GetIsNullForSQL() & "(periodmonth,0) * 30) <= " & J
                             Else
                                 SQL = SQL & " union all select ' " & (CInt(mSlabs(i - 1)) + 1) & " To " & J & " ' as heading,count(*) TotalRec,sum(depositamount) - " & GetIsNullForSQL() & "(sum(l.TrnAmt),0) TotalAmt" & _
-                                      " from depositmaster d " & _
-                                      " left outer join (select Acno,DepositNumber,sum(TrnAmt) as TrnAmt from " & _
-                                      " (select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from " & mStrTrnMonth & " where crdr <4 and trndate >'" & GetDateStringForSQL(mStDate, False) & "' and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1" & _
-                                      " group by acno,DepositNumber " & _
-                                      "  union all " & _
-                                      "select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from dailytransactions   where crdr <4  and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 group by acno,DepositNumber ) " & _
-                                      " u group by Acno,DepositNumber ) l  on d.acno =l.acno and d.depositnumber =l.depositnumber " & _
+                                      " from depositmaster d " & mRDCredit & _
                                       " where scheme in (" & mSelAcID & " )  and (" & GetIsNullForSQL() & "(status,0) <> 9  or (" & GetIsNullForSQL() & "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(mStDate, False) & "')) ) " & _
                                       " and depositamount > 0  and depositdate <='" & GetDateStringForSQL(mStDate, False) & "' and (" & GetIsNullForSQL() & "(status,0) <> 3  or (" & GetIsNullForSQL() & "(status,0)=3 and renewaldate <='" & GetDateStringForSQL(mStDate, False) & "')) and scheme not in(select code from accounttype where basetype = 6 and IsOpenEndedFD = 1) and " & GetIsNullForSQL() & "(perioddays,0) + (" & GetIsNullForSQL() & "(periodmonth,0) * 30) between " & (CInt(mSlabs(i - 1)) + 1) & " and " & J
                             End If
@@ -143,13 +134,7 @@ Partial Public Class clsReport4
                             SQL = SQL & " union all "
                         End If
                         SQL = SQL & " select ' Other Range ' as heading,count(*) TotalRec,sum(depositamount) TotalAmt" & _
-                              " from depositmaster d " & _
-                              " left outer join (select Acno,DepositNumber,sum(TrnAmt) as TrnAmt from " & _
-                              " (select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from " & mStrTrnMonth & " where crdr <4 and trndate >'" & GetDateStringForSQL(mStDate, False) & "' and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1" & _
-                              " group by acno,DepositNumber " & _
-                              "  union all " & _
-                              "select Acno,DepositNumber," & GetIsNullForSQL() & "(sum(Amount),0) as TrnAmt from dailytransactions   where crdr <4  and actype in (" & mSelAcID & " ) and status = 0 and type <26 and authorised = 1 " & _
-                            " group by acno,DepositNumber ) u group by Acno,DepositNumber )  l  on d.acno =l.acno and d.depositnumber =l.depositnumber " & _
+                              " from depositmaster d " & mRDCredit & _
                               " where scheme in (" & mSelAcID & " )  and (" & GetIsNullForSQL() & "(status,0) <> 9  or (" & GetIsNullForSQL() & "(Status,0)=9 and (closingdate>'" & GetDateStringForSQL(mStDate, False) & "')) )  and depositamount > 0  and scheme  in(select code from accounttype where basetype = 6 and IsOpenEndedFD = 1) "
                         mSQLFinal = mSQLFinal & SQL
                     Else
