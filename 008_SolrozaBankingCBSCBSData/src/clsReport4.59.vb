@@ -18,12 +18,11 @@ Partial Public Class clsReport4
     ''' </summary>
     Public Function CIBReport(ByRef blnData As Boolean, ByVal pFDate As Date, ByVal pLoanSanc As Double, ByVal mworkingdate As DateTime, ByVal mbranchcode As Short, ByVal userid As String, ByVal terminalid As Integer) As CrystalDecisions.CrystalReports.Engine.ReportDocument
 
-        Dim strQ, strDisbursementSel, strAcList, strFilter As String
+        Dim strDisbursementSel, strAcList, strFilter As String
         Dim Report As New clsCallReport
         strAcList = ""
         Dim mTable As New DataTable
         strFilter = ""
-        strQ = ""
         Try
 
             Dim strSecLanCheck As String
