@@ -104,13 +104,12 @@ Partial Public Class clsReport5
         strSQL = "select alphacode,branchcode,acno,customernumber,name,currencycode,openingbalance,clearbalance,avgbalance,grpid,grpdescr from " & mTempTableName & " order by grpid,avgbalance"
         dtTemp = OpenDataTable(strSQL, "", True)
         AddToLog("GetAverageBalRep", strSQL)
+        ' The rows are already held in dtTemp, so the table can go before the report is bound.
+        DropTableExist(mTempTableName, True)
         If dtTemp.Rows.Count <= 0 Then
-            DropTableExist(mTempTableName, True)
             BlnDataChk = False
             Return Nothing
         End If
-        ' The rows are already held in dtTemp, so the table can go before the report is bound.
-        DropTableExist(mTempTableName, True)
         With oCallReport.m_Report
             .Database.Tables(0).SetDataSource(dtTemp)
 
