@@ -284,6 +284,18 @@ Partial Public Class clsReport5
                 ' filters added after this line reach only the summary queries.
                 tmpCrQry = tmpCrQry & tmpStrClgBank
 
+                If TrnType = 2 Then
+                    ' The detail query gets the same type widening and VoucherTakenFrom filter as
+                    ' the summary passes, so the two must be changed together or totals and
+                    ' details will disagree.
+                    tmpCrQry = Replace(tmpCrQry, "A.Type<26", "A.Type<27")
+                    If pDayEB = 1 Then
+                        tmpCrQry = tmpCrQry & " and a.VoucherTakenFrom = 195"
+                    ElseIf pDayEB = 2 Then
+                        tmpCrQry = tmpCrQry & " and a.VoucherTakenFrom in (191,192)"
+                    End If
+                End If
+
 
                 ' The sort follows the report layout: account-wise groups by currency, base type,
                 ' type and account; otherwise the clearing bank comes first.
@@ -539,17 +551,6 @@ Partial Public Class clsReport5
 
                 End Try
 
-                If TrnType = 2 Then
-                    ' The detail query gets the same type widening and VoucherTakenFrom filter as
-                    ' the summary passes, so the two must be changed together or totals and
-                    ' details will disagree.
-                    tmpCrQry = Replace(tmpCrQry, "A.Type<26", "A.Type<27")
-                    If pDayEB = 1 Then
-                        tmpCrQry = Replace(tmpCrQry, " order by ", " and a.VoucherTakenFrom = 195 order by ")
-                    ElseIf pDayEB = 2 Then
-                        tmpCrQry = Replace(tmpCrQry, " order by ", " and a.VoucherTakenFrom in (191,192) order by ")
-                    End If
-                End If
                 rsBnk = OpenDataTable(tmpCrQry, "", True)
                 AddToLog("GetBankWiseClgScroll", tmpCrQry)
                 If rsBnk.Rows.Count <= 0 Then
