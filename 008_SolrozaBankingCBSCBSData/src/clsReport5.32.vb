@@ -24,7 +24,7 @@ Partial Public Class clsReport5
 
         Dim inI As Byte
         Dim stAcc As String
-        Dim boolQbr As Boolean, dtmTemp As Date, blnNodata As Boolean
+        Dim boolQbr As Boolean, blnNodata As Boolean
         Dim mSql As System.Text.StringBuilder = New System.Text.StringBuilder
         Dim mDt As DataTable = New DataTable()
         Dim mCallRpt As New clsCallReport()
@@ -192,12 +192,10 @@ Partial Public Class clsReport5
 
             End If
 
-            ' One pass per month: dtmTemp is the first of dtmTempLoop's month and picks the table
-            ' name. dtmTempLoop itself starts on day 1 of Stdate's month and moves on a month at a time.
+            ' One pass per month: dtmTempLoop starts on day 1 of Stdate's month, picks the table
+            ' name and moves on a month at a time.
             Do While dtmTempLoop <= EnDate
-                dtmTemp = DateSerial(dtmTempLoop.Year, dtmTempLoop.Month, 1)
-
-                pTrnTableName = GetTrnMonthTableName(dtmTemp, False)
+                pTrnTableName = GetTrnMonthTableName(dtmTempLoop, False)
                 ' Both sides are upper-cased, so the MonthlyTrn match ignores case.
                 If InStr(pTrnTableName.ToUpper().ToUpper, "MonthlyTrn".ToUpper) > 0 Then
                     boolQbr = True
