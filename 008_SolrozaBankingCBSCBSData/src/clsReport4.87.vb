@@ -35,7 +35,7 @@ Partial Public Class clsReport4
         Dim l_reportDataTable As DataTable
 
         Try
-            l_langId = ci.TextInfo.CultureName
+            l_langId = ci.TextInfo.CultureName.ToUpper(CultureInfo.InvariantCulture)
 
             Select Case summDet
 
@@ -73,7 +73,7 @@ Partial Public Class clsReport4
                     ' the row in the current UI culture when one exists.
                     strsql += " from profitsharingaccounts pa " & _
                                 " inner join (SELECT a.Code as Code,isnull(b.Descr,a.Descr) AS Descr FROM profitsharingmst a LEFT OUTER JOIN" & _
-                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId.ToUpper(CultureInfo.InvariantCulture) & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
+                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
                                 " on pa.code = pm.code " & _
                                 " inner join accounts ac on pa.acno = ac.acno "
                     If pBranchcode = HOBRANCHCODE Then
@@ -168,7 +168,7 @@ Partial Public Class clsReport4
                                 " inner join GLPL G on BS.auto = G.subgroupauto " & _
                                 " inner join profitsharingaccounts ps on G.acno = ps.acno " & _
                                 " inner join (SELECT a.Code as Code,isnull(b.Descr,a.Descr) AS Descr FROM profitsharingmst a LEFT OUTER JOIN" & _
-                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId.ToUpper(CultureInfo.InvariantCulture) & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
+                                " profitsharingmst b ON a.Code=b.Code AND UPPER(b.LangID)='" & l_langId & "' WHERE UPPER(a.LangID)='EN-US') pm" & _
                                 " on ps.code = pm.code "
                     ' Head office uses glpl alone. Branches also join branchglpl, so only accounts
                     ' present for that branch appear.
