@@ -381,13 +381,9 @@ Partial Public Class clsReport5
             If mBranchCode <> HOBRANCHCODE Then
                 strSQL = strSQL & " and a.branchcode =" & mBranchCode
             End If
-            If DBType = DataBaseTypeEnum.ORACLE Then
-                ' On Oracle, acno here is the account-count alias, so customers are listed from
-                ' fewest accounts upward.
-                strSQL = strSQL & " order by  acno "
-            Else
-                strSQL = strSQL & " order by  acno "
-            End If
+            ' acno here is the account-count alias, so customers are listed from fewest accounts
+            ' upward.
+            strSQL = strSQL & " order by  acno "
 
             rsCHigh = OpenDataTable(strSQL, "", True)
             AddToLog("GetCustomerHigh", strSQL)
