@@ -74,23 +74,18 @@ Partial Public Class clsReport5
                         strTmpTrnFrom = "TmpTrnScBr" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                         Call DropTableExist(strTmpTrnFrom, True)
                         strTmpFromSqlstring = " Create Table " & strTmpTrnFrom & " AS "
-                        If mSDate.Month = mEDate.Month AndAlso mSDate.Year = mEDate.Year Then
-                            strTableName = GetTrnMonthTableName(mSDate, True)
-                        Else
-                            strTableName = "MonthlyTrnView"
-                        End If
                     Else
                         ' The "#" prefix makes this a session-local SQL Server temp table, filled
                         ' by SELECT ... INTO.
                         strTmpTrnFrom = "#TmpTrnScBr" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & TerminalId
                         strTmpInto = " Into " & strTmpTrnFrom & " "
-                        ' A range inside one month and year reads that month table,
-                        ' and anything else reads the multi-month view.
-                        If mSDate.Month = mEDate.Month And mSDate.Year = mEDate.Year Then
-                            strTableName = GetTrnMonthTableName(mSDate, True)
-                        Else
-                            strTableName = "MonthlyTrnView"
-                        End If
+                    End If
+                    ' A range inside one month and year reads that month table,
+                    ' and anything else reads the multi-month view.
+                    If mSDate.Month = mEDate.Month And mSDate.Year = mEDate.Year Then
+                        strTableName = GetTrnMonthTableName(mSDate, True)
+                    Else
+                        strTableName = "MonthlyTrnView"
                     End If
                     strTmpTrn = strTmpTrnFrom
                 End If
