@@ -114,7 +114,7 @@ Partial Public Class clsReport5
                 strSql.Append(" t.ConvertRate ,   t.ConvertAmount , t.DecimalAmount ,t.toCurrencyCode ,t.ToCurrencyRate   ")
                 strSql.Append(" from TrnCurrencyConversion t ," & strTempMonthlyTrans & " d ")
                 strSql.Append(" where t.Trndate between  '" + GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'  ")
-                strSql.Append(" and t.BranchCode = " & mBranchCode & " and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.VoucherType <> 1038 and d.type <> 51 ")
+                strSql.Append(" and t.BranchCode = " & mBranchCode & " and d.VoucherType <> 1038 and d.type <> 51 ")
                 strSql.Append(" and d.ScrollID = t.ScrollID and t.trnDate = d.trnDate  and t.BranchCOde = d.branchCOde ")
                 strSql.Append(" and t.currencyCode = d.CurrencyCode and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.CrDr= 1 and t.PaymentDone=1")
 
@@ -125,7 +125,7 @@ Partial Public Class clsReport5
                 strSql.Append(" t.ConvertRate ,   t.ConvertAmount , t.DecimalAmount ,t.toCurrencyCode ,t.ToCurrencyRate   ")
                 strSql.Append(" from TrnCurrencyConversion t ,DailyTransactions d ")
                 strSql.Append(" Where t.Trndate between  '" + GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "'  ")
-                strSql.Append(" and t.BranchCode = " & mBranchCode & " and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.VoucherType <> 1038 and d.type <> 51 ")
+                strSql.Append(" and t.BranchCode = " & mBranchCode & " and d.VoucherType <> 1038 and d.type <> 51 ")
                 strSql.Append(" and d.ScrollID = t.ScrollID and t.trnDate = d.trnDate  and t.BranchCOde = d.branchCOde ")
                 strSql.Append(" and t.currencyCode = d.CurrencyCode and " & GetIsNullForSQL() & "(d.status,0)<>1 and d.CrDr= 1 and t.PaymentDone=1")
 
