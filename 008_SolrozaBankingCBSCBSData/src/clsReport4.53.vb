@@ -25,6 +25,7 @@ Partial Public Class clsReport4
         Dim strTempBalTableName As String 'tmp table for Balances
         Dim strTempLimitTableName As String 'tmp table tot fecth limiit info
         Dim strAcFilter, strAcOpenFilter As String
+        Dim strOpenDateFilter As String = String.Empty
         Dim objRpt As New clsCallReport
         Dim DTReport As New DataTable
         Dim bytSumm As Short
@@ -50,9 +51,12 @@ Partial Public Class clsReport4
             dsAccounts = New dStatistics
 
             If mFAcOpenDate <> mworkingdate Then
-                strAcOpenFilter = " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
+                strOpenDateFilter = " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
                     "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "' "
             End If
+            ' The temp account tables below take the opening-date part alone; the report query
+            ' adds the customer base type.
+            strAcOpenFilter = strOpenDateFilter
 
             If bytCusttype > 0 Then
                 strAcOpenFilter &= " and c.BaseType =" & bytCusttype
@@ -135,12 +139,7 @@ Partial Public Class clsReport4
 
                         strSQL = " create table " & strTempAccTableName & _
                         " as select acno from accounts a where a.acno between " & pFAcNo & _
-                        " and " & pTAcNo
-
-                        If mFAcOpenDate <> mworkingdate Then
-                            strSQL = strSQL & " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
-                            "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
-                        End If
+                        " and " & pTAcNo & strOpenDateFilter
 
                         If pIncludeCloseAc = 0 Then
                             strSQL = strSQL & " and (NVL(a.Status,0)<>9 or (a.Status=9 and a.closingdate > '" & GetDateStringForSQL(mTAcOpenDate, False) & "')) "
@@ -168,12 +167,7 @@ Partial Public Class clsReport4
 
                         strSQL = " select acno into " & strTempAccTableName & _
                             " from accounts a where a.acno between " & pFAcNo & _
-                            " and " & pTAcNo & " and a.branchcode<>9999"
-
-                        If mFAcOpenDate <> mworkingdate Then
-                            strSQL = strSQL & " and A.OpeningDate between '" & GetDateStringForSQL(mFAcOpenDate, False) & _
-                            "'  and  '" & GetDateStringForSQL(mTAcOpenDate, False) & "'"
-                        End If
+                            " and " & pTAcNo & " and a.branchcode<>9999" & strOpenDateFilter
 
                         If pIncludeCloseAc = 0 Then
                             strSQL = strSQL & " and (isnull(a.Status,0)<>9 or (a.Status=9 and a.closingdate > '" & GetDateStringForSQL(mTAcOpenDate, False) & "')) "
