@@ -102,6 +102,10 @@ Partial Public Class clsReport4
 
                 strQuery = String.Empty
 
+                ' The SQL Server period queries below write the report date as dd-MMM-yyyy
+                ' with English month names.
+                Dim strRepDate As String = CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US"))
+
                 If (strMonthSlab <> "") Then
                     If DBType = EnumClass.DataBaseTypeEnum.SqlServer Then
                         ' A deposit is counted if it was placed on or before the report date
@@ -112,11 +116,11 @@ Partial Public Class clsReport4
                                       "(select acno,Depositnumber,sum(Amount) revamt from " & tmpTableName & " group " & _
                                       " by acno,DepositNumber ) n on dm.acno = n.acno and dm.depositnumber = n.depositnumber " & _
                                       " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & _
-                                      CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'))" & _
-                                      " and DM.DepositDate <=' " & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'" & _
+                                      strRepDate & "'))" & _
+                                      " and DM.DepositDate <=' " & strRepDate & "'" & _
                                       " and DM.SCHEME = AT.Code" & _
                                       " and isnull(DM.periodmonth,0) <> 0 " & _
-                                      " And DM.scheme IN (" & strScheme & ")" & IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "') ", " ") & _
+                                      " And DM.scheme IN (" & strScheme & ")" & IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & strRepDate & "') ", " ") & _
                                       " group by AT.CODE,AT.ACCOUNTNAME,DM.periodmonth" & _
                                       " ORDER BY AT.CODE,AT.ACCOUNTNAME,DM.periodmonth "
                     ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
@@ -150,13 +154,13 @@ Partial Public Class clsReport4
                                       " from ACCOUNTTYPE AT , depositmaster DM  left outer join " & _
                                       "(select acno,Depositnumber,sum(Amount) revamt from " & tmpTableName & " group " & _
                                       " by acno,Depositnumber ) n on dm.acno = n.acno and dm.depositnumber = n.depositnumber " & _
-                                      " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "'))" & _
+                                      " where (DM.status <> 9 or (DM.status = 9 and DM.closingdate > '" & strRepDate & "'))" & _
                                       " and DM.scheme IN (" & strScheme & ")" & _
                                       " and DM.SCHEME = AT.Code" & _
-                                      " and DM.DepositDate <='" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & _
+                                      " and DM.DepositDate <='" & strRepDate & _
                                       "' and isnull(DM.periodmonth,0) = 0 " & _
                                       "and isnull(DM.PeriodDays,0) <> 0   " & _
-                                      IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US")) & "') ", " ") & _
+                                      IIf(isForOverDue, " and (dm.overduedate is null or dm.overduedate > '" & strRepDate & "') ", " ") & _
                                       " group by AT.CODE,AT.ACCOUNTNAME,DM.perioddays " & _
                                       " order by AT.CODE,AT.ACCOUNTNAME,DM.perioddays "
 
