@@ -81,9 +81,9 @@ Partial Public Class clsReport5
             ' A range applies only when both NPA codes are non-zero, and a lone from-code gives an
             ' exact match. A lone to-code with mNpaCode 0 adds no NPA filter.
             If mNpaCode <> 0 And mToNPACode <> 0 Then
-                sbAmount = IIf(sbAmount = "", " And am.NPACode between " & mNpaCode & " And " & mToNPACode, " and am.NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
+                sbAmount = IIf(sbAmount = "", " And am.NPACode between " & mNpaCode & " And " & mToNPACode, sbAmount & " and am.NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
             ElseIf mNpaCode <> 0 Then
-                sbAmount = IIf(sbAmount = "", " And am.NPACode =" & mNpaCode, " and am.NPACode = " & mNpaCode)
+                sbAmount = IIf(sbAmount = "", " And am.NPACode =" & mNpaCode, sbAmount & " and am.NPACode = " & mNpaCode)
             End If
             ' For JCB back-dated runs the NPA filter must test the historical code from the i2
             ' join, not the current code on accountmaster. This only works in query text that
@@ -133,7 +133,7 @@ Partial Public Class clsReport5
             ' Assigned after the DB-specific form, so for this bank nature NpaInterest is always
             ' added to NPAINT on either database.
             If intBankNature = EnumClass.BankNatureEnum.SongyaBankingsystem Then
-                stradv = " (ISNULL(interestind7,0) + ISNULL(NpaInterest,0) + ISNULL(penalinterestind7,0)) AS NPAINT"
+                stradv = " (" & GetIsNullForSQL() & "(interestind7,0) + " & GetIsNullForSQL() & "(NpaInterest,0) + " & GetIsNullForSQL() & "(penalinterestind7,0)) AS NPAINT"
             End If
 
             ' The slab variant later replaces this choice with 13435. NonPerformanceLoanRep 1
@@ -189,7 +189,7 @@ Partial Public Class clsReport5
                                              " la.acno = a.acno and nvl(la.status,0)<>9 and la.authorised=0 ) as DocumentDate ," & _
                                              "NVL((Select Descr From Accountstatus where code = a.status and langid = '" & strOraLang & "')," & _
                                              "(Select Descr From Accountstatus where code = a.status and langid = 'en-US')) as AcStatus," & _
-                                             "a.Openingdate AS Openingdate, NVL((NVL(l.DueInstalment,0) - NVL(l.PaidInstalment,0)),0) as oDUInstall,am.drinterest" & _
+                                             "a.Openingdate AS Openingdate, NVL((NVL(l.DueInstalment,0) - NVL(l.PaidInstalment,0)),0) as oDUInstall,am.drinterest,am.accumulatedint" & _
                                              " from accounts a, loandetails l, Accounttype at ," & _
                                              "  accountmaster am, iNPAParameter np " & _
                                              " where a.acno=l.acno(+) and at.code = a.actype and at.currencycode = a.currencycode " & _
@@ -218,9 +218,9 @@ Partial Public Class clsReport5
                                             " NVL((NVL(l.DueCharges,0) - NVL(l.RecCharges,0)),0) as overCharges, " & _
                                             " NVL((NVL(l.DueInstalment,0) - NVL(l.PaidInstalment,0)),0) as oDUInstall," & _
                                             "NVL(l.NumberOfInst,0) as NumberOfInst, " & _
-                                            " FinIntAmt = NVL((select sum(amount) from interestmaster where intapplydate between '" & GetDateStringForSQL(dtFrom, False) & "' And '" & GetDateStringForSQL(dtTo, False) & "' and acno = am.acno),0) , NPACode ,( select  NVL(l.Name,'') " & _
+                                            " NVL((select sum(amount) from interestmaster where intapplydate between '" & GetDateStringForSQL(dtFrom, False) & "' And '" & GetDateStringForSQL(dtTo, False) & "' and acno = am.acno),0) as FinIntAmt , NPACode ,( select  NVL(l.Name,'') " & _
                                 "from	NPASubCodeMst l   where(NVL(l.NPAcode, 0) = NVL(am.NPACode, 0))  and NVL(l.NPASubcode,0) = NVL(am.NPASubcode,0))  as NPASubcodeDescr" & _
-                                            "  , a.BranchCode,isnull(np.classification,'') as npadescr, a.Acno, at.Alphacode ,a.name, "
+                                            "  , a.BranchCode,NVL(np.classification,'') as npadescr, a.Acno, at.Alphacode ,a.name, "
 
                         If mWorkingDate = vrLStDate Then
                             strQuery = strQuery & " clearbalance as Principle, "
@@ -238,20 +238,20 @@ Partial Public Class clsReport5
                                              "  (Select min(sanctiondate) from LimitAccount la where  la.acno = a.acno) as sanctiondate," & _
                                              "(Select min(renewaldate) from LimitAccount la where  la.acno = a.acno and nvl(la.status,0)<>9 and la.authorised=0) as LimitExpiryDate ," & _
                                              " (NVL((Select sum(Amount) from " & strExtraTrnTable & " where status = 0 and authorised = 1 and crdr in (1,2,3) and acno = am.acno and trndate >= am.npadate ),0)" & _
-                                             " - isnull((Select sum(o.Amount) from outwardreturn o where o.acno = am.acno and o.trndate >= (select min(trndate)" & _
+                                             " - NVL((Select sum(o.Amount) from outwardreturn o where o.acno = am.acno and o.trndate >= (select min(trndate)" & _
                                              " from " & strExtraTrnTable & ") and status = 0 and authorised = 1),0)) as  netrecovery ,(Select min(Documentdate) from LimitAccount la where " & _
                                              " la.acno = a.acno and nvl(la.status,0)<>9 and la.authorised=0 ) as DocumentDate ," & _
                                              " (NVL((Select sum(Amount) from MonthlyTransactions where status = 0 and authorised = 1 and crdr in (1,2,3) and acno = am.acno and trndate between '" & GetDateStringForSQL(dtFrom, False) & "' And '" & GetDateStringForSQL(dtTo, False) & "' ),0)" & _
-                                             " - isnull((Select sum(o.Amount) from outwardreturn o where o.acno = am.acno and o.trndate between '" & GetDateStringForSQL(dtFrom, False) & "' And '" & GetDateStringForSQL(dtTo, False) & "'" & _
+                                             " - NVL((Select sum(o.Amount) from outwardreturn o where o.acno = am.acno and o.trndate between '" & GetDateStringForSQL(dtFrom, False) & "' And '" & GetDateStringForSQL(dtTo, False) & "'" & _
                                              " and status = 0 and authorised = 1),0)) as Fin_YearCredit " & _
                                               " , NVL((Select Descr From Accountstatus where code = a.status and langid = '" & strOraLang & "')," & _
                                              "(Select Descr From Accountstatus where code = a.status and langid = 'en-US')) as AcStatus," & _
-                                             "a.Openingdate AS Openingdate" & _
+                                             "a.Openingdate AS Openingdate,am.drinterest,am.accumulatedint" & _
                                              " from accounts a, loandetails l, Accounttype at ," & _
                                              "  accountmaster am, iNPAParameter np " & _
                                              " where a.acno=l.acno(+) and at.code = a.actype and at.currencycode = a.currencycode " & _
                                              " And a.acno = am.acno And am.npacode = np.code(+) and am.NPASubcode = np.NPASubcode(+) " & _
-                                             " and NVL(npacode, 0) > 0) and ((NVL(a.status,0) <> 9) or (NVL(a.status,0)=9 and a.Closingdate >= '" & GetDateStringForSQL(vrLStDate, False) & "')) and a.acno between " & dblLStAcno & " and " & dblLEndAcno & sbAmount & " order by NpaCode, a.acno"
+                                             " and NVL(npacode, 0) > 0 and ((NVL(a.status,0) <> 9) or (NVL(a.status,0)=9 and a.Closingdate >= '" & GetDateStringForSQL(vrLStDate, False) & "')) and a.acno between " & dblLStAcno & " and " & dblLEndAcno & sbAmount & " order by NpaCode, a.acno"
 
                     End If
 
@@ -693,6 +693,8 @@ Partial Public Class clsReport5
                                                     " NVL((Select sum(sd.valuen) from  SecurityData sd where sd.acno = am.acno and sd.fieldnumber = 99 and NVL(sd.valuen,0) <> 0 ),0) as Security" & _
                                                     " from accountmaster am left outer join inpaparameter np on np.code = (case when npacode = 0 or npacode is null then 1 else npacode end) and " & GetIsNullForSQL() & "(np.NPASubCode,0) = " & GetIsNullForSQL() & "(am.NPASubcode,0) " & _
                                                     ", accounts a where basetype in (4,5) and NVL(a.status,0) <> 9 and am.acno = a.acno " & Replace(sbAmount & "", "i2.", "am.") & " order by NpaCode, a.acno "
+                        strQuery = " with inline1 as (SELECT   acno,openingbalance" & _
+                                            "  FROM balances WHERE trndate >'" & GetDateStringForSQL(vrLStDate, False) & "' ORDER BY trndate) " & strQuery
                     Else
                         strQuery = "Select ( select  " & GetIsNullForSQL() & "(l.Name,'') " & _
                                                     "from	NPASubCodeMst l   where(" & GetIsNullForSQL() & "(l.NPAcode, 0) = " & GetIsNullForSQL() & "(am.NPACode, 0))  and " & _
