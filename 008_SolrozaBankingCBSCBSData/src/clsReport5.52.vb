@@ -150,6 +150,12 @@ ByVal mFromTerm As Integer, ByVal mToTerm As Integer, ByVal mFromDate As Date, _
                           " where a.actype =  at.code and a.currencycode=at.currencycode and a.acno = g.acno and at.loanterm between " & mFromTerm & " And " & mToTerm & " and at.basetype = 5 And at.code Between " & _
                           mFromAcType & " and " & mToAcType & " and " & GetIsNullForSQL() & "(isborrowertype,0) = " & IIf(mProgId = 79279, 0, 1))
 
+                    If mProgId = 79279 Then
+                        sqlStr.Append(" and " & GetIsNullForSQL() & "(borroweractype,0) <> 0 ")
+                    Else
+                        sqlStr.Append(" and " & GetIsNullForSQL() & "(borroweractype,0) = 0 ")
+                    End If
+
                     sqlStr.Append(" group by at.code,at.alphacode,at.accountname,at.loanterm,at.isborrowertype,at.NoofAutomaticRenewal")
                     ' The derived table is aliased at so the shared Order By at.LoanTerm, at.Code
                     ' works in both shapes of the query. Rows with zero credit, debit and opening
@@ -323,6 +329,12 @@ ByVal mFromTerm As Integer, ByVal mToTerm As Integer, ByVal mFromDate As Date, _
                    " where a.acno = g.acno and a.actype =  at.code and a.currencycode=at.currencycode " & _
                    " and at.basetype = 5 And at.code Between " & _
                    mFromAcType & " and " & mToAcType & " and at.loanterm between " & mFromTerm & " And " & mToTerm & " and " & GetIsNullForSQL() & "(isborrowertype,0) = " & IIf(mProgId = 79279, 0, 1))
+
+                    If mProgId = 79279 Then
+                        sqlStr.Append(" and " & GetIsNullForSQL() & "(borroweractype,0) <> 0 ")
+                    Else
+                        sqlStr.Append(" and " & GetIsNullForSQL() & "(borroweractype,0) = 0 ")
+                    End If
 
                     sqlStr.Append(" group by at.code,at.alphacode,at.accountname,at.loanterm,at.isborrowertype,a.acno,a.name,g.bal,at.NoofAutomaticRenewal ")
                     ' This drops accounts with nothing to show before the outer grouping, and
