@@ -80,7 +80,7 @@ Partial Public Class clsReport5
 
             ' An empty result gives Nothing with blnData False, so callers must check blnData
             ' before using the return value.
-            If rptDataSet.Rows.Count <= 0 Then blnData = False : GetIntRateLockList = Nothing : Exit Function
+            If rptDataSet.Rows.Count <= 0 Then blnData = False : m_Report.m_Report.Close() : m_Report.m_Report.Dispose() : GetIntRateLockList = Nothing : Exit Function
 
             m_Report.m_Report.Database.Tables(0).SetDataSource(rptDataSet)
             ' If a named text object is missing from the layout, the exception is dropped and the
@@ -141,7 +141,7 @@ Partial Public Class clsReport5
             AddToLog("GetAccRecoveryAssignList", sql)
             rptDataSet = OpenDataTable(sql, "", True)
 
-            If rptDataSet.Rows.Count <= 0 Then blnData = False : GetAccRecoveryAssignList = Nothing : Exit Function
+            If rptDataSet.Rows.Count <= 0 Then blnData = False : m_Report.m_Report.Close() : m_Report.m_Report.Dispose() : GetAccRecoveryAssignList = Nothing : Exit Function
 
             m_Report.m_Report.Database.Tables(0).SetDataSource(rptDataSet)
             Try
