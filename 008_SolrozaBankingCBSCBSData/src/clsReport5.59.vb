@@ -27,7 +27,7 @@ Partial Public Class clsReport5
         Dim mActType As String
         mActType = String.Empty
         Try
-            If pCurr <> "ALL" Then
+            If pCurr <> "ALL" And pCurr <> "" Then
                 mCurrCode = " and a.CurrencyCode = '" & pCurr & "'"
             End If
 
@@ -51,7 +51,7 @@ Partial Public Class clsReport5
                 'formulate the data query now
                 If mworkingdate = mgetDate Then
                     If (DBType = EnumClass.DataBaseTypeEnum.Oracle) Then
-                        strsql = " select substr(acm.OldAcno,1,instr('-',acm.OldAcno,1,1) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name,a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal, "
+                        strsql = " select substr(acm.OldAcno,1,instr(acm.OldAcno,'-',1,1) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name,a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal, "
                     Else
                         strsql = " select substring(acm.OldAcno,1,charindex('-',acm.OldAcno) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name, a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal, "
                     End If
@@ -60,7 +60,7 @@ Partial Public Class clsReport5
                         " a.Acno=AcNo and " & GetIsNullForSQL() & "(status,0)<>9 and " & GetIsNullForSQL() & "(TodAtInt,0)<>1 and RenewalDate >= '" & GetDateStringForSQL(mgetDate, False) & "') ,0) as LimitAmount , " & _
                         GetIsNullForSQL() & "((select  sum(drawingpower) from limitaccount where  acno = a.acno and " & GetIsNullForSQL() & "(status,0)<>9 and " & GetIsNullForSQL() & "(TodAtInt,0)<>1 and RenewalDate >= '" & GetDateStringForSQL(mgetDate, False) & "' ),0) as drawingPower ," & _
                         "  b.ClearBalance as Balance from Accounts a ,accountmaster b,accounttype At,AccountMapping acm   " & _
-                        " where   a.Acno=b.Acno and A.BaseType = At.BaseType AND A.Actype = At.Code and  " & GetIsNullForSQL() & "(a.Status,0)<>9  and at.code = a.actype and a.actype in (" & strSelection & ") " & mActType & " and acm.Acno = a.Acno "
+                        " where   a.Acno=b.Acno and A.BaseType = At.BaseType AND A.Actype = At.Code and  " & GetIsNullForSQL() & "(a.Status,0)<>9  and at.code = a.actype and a.actype in (" & strSelection & ") " & mActType & mCurrCode & " and acm.Acno = a.Acno "
 
                     If mSkipZerobal = True Then
                         strsql = strsql & " and b.clearbalance <> 0 "
@@ -72,7 +72,7 @@ Partial Public Class clsReport5
 
                     'formulate the data query now
                     If (DBType = EnumClass.DataBaseTypeEnum.Oracle) Then
-                        strsql = "select substr(acm.OldAcno,1,instr('-',acm.OldAcno,1,1) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name,a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal , "
+                        strsql = "select substr(acm.OldAcno,1,instr(acm.OldAcno,'-',1,1) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name,a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal , "
                     Else
                         strsql = "select substring(acm.OldAcno,1,charindex('-',acm.OldAcno) - 1) as OldAcno , at.accountname,at.code,at.AlphaCode, a.acno,a.name, a.eefcaper as Rate1," & GetIsNullForSQL() & "(at.NoofAutomaticRenewal,999) as NoofAutomaticRenewal , "
                     End If
@@ -91,7 +91,7 @@ Partial Public Class clsReport5
                         GetIsNullForSQL() & "((select top 1 Closingbalance  from Balances where Acno= a.acno and trndate <= '" & GetDateStringForSQL(mgetDate, False) & "'  order by trndate desc),0) as Balance "
                     End If
                     strsql = strsql & " from Accounts a ,accountmaster b,accounttype At,AccountMapping acm " & _
-                        " where  a.Acno = b.Acno And A.BaseType = At.BaseType And A.Actype = At.Code  and at.code = a.actype and a.actype in (" & strSelection & ") " & mActType & _
+                        " where  a.Acno = b.Acno And A.BaseType = At.BaseType And A.Actype = At.Code  and at.code = a.actype and a.actype in (" & strSelection & ") " & mActType & mCurrCode & _
                         "   and " & GetIsNullForSQL() & "(a.Status,0)<>9 and acm.Acno = a.Acno "
                     If mSkipZerobal = True Then
 
