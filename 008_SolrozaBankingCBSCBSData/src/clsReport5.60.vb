@@ -66,7 +66,7 @@ Partial Public Class clsReport5
                 strSql.AppendLine("    " & GetIsNullForSQL() & "(sum(Amount),0) as Debit from dailytransactions d, accounttype at ")
                 strSql.AppendLine("    where d.Actype=at.code and at.basetype in (" & strBaseTypes & ") ")
                 strSql.AppendLine("    and d.crdr > 3 and d.status = 0 and d.type <26 and d.authorised = 1   ")
-                strSql.AppendLine("    group by d.branchcode,at.code,d.currencycode) b on  g.branchcode=a.branchcode and b.actype=att.code and b.currencycode=att.CurrencyCode and a.branchcode=b.branchcode and a.actype=b.actype and a.currencycode=b.currencycode ")
+                strSql.AppendLine("    group by d.branchcode,at.code,d.currencycode) b on  g.branchcode=b.branchcode and b.actype=att.code and b.currencycode=att.CurrencyCode ")
                 ' Account types with no credit and no debit for the day are left out, even when
                 ' they have an opening balance.
                 strSql.AppendLine("where (" & GetIsNullForSQL() & "(credit,0) <> 0 or " & GetIsNullForSQL() & "(debit,0) <> 0) and att.BaseType in (" & strBaseTypes & ") ")
@@ -94,7 +94,7 @@ Partial Public Class clsReport5
                 strSql.AppendLine("    " & GetIsNullForSQL() & "(sum(Amount),0) as Debit from " & sTrnTable & " d, accounttype at ")
                 strSql.AppendLine("    where d.Actype=at.code and at.basetype in (" & strBaseTypes & ") ")
                 strSql.AppendLine("    and d.crdr > 3 and d.status = 0 and d.type <26 and d.authorised = 1  and d.trndate='" & GetDateStringForSQL(varDate, False) & "' ")
-                strSql.AppendLine("    group by d.branchcode,at.code,d.currencycode) b on  g.branchcode=a.branchcode and b.actype=att.code and b.currencycode=att.CurrencyCode and a.branchcode=b.branchcode and a.actype=b.actype and a.currencycode=b.currencycode ")
+                strSql.AppendLine("    group by d.branchcode,at.code,d.currencycode) b on  g.branchcode=b.branchcode and b.actype=att.code and b.currencycode=att.CurrencyCode ")
                 strSql.AppendLine("where (" & GetIsNullForSQL() & "(credit,0) <> 0 or " & GetIsNullForSQL() & "(debit,0) <> 0) and att.BaseType in (" & strBaseTypes & ") ")
                 strSql.AppendLine("order by  g.branchcode,att.CurrencyCode,att.BaseType,att.code")
             End If
