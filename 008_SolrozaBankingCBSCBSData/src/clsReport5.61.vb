@@ -221,7 +221,7 @@ Partial Public Class clsReport5
                 ' these objects still returns the report.
                 Try
                     CType(clsReport.m_Report.ReportDefinition.ReportObjects.Item("txtBankName"), TextObject).Text = gStrRepHeader
-                    CType(clsReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "Employee Loan Register : From A/c " & mFromAcno & " To " & mToAcno & " As On " & varWorkingDate.ToString("dd/MM/yyyy")
+                    CType(clsReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "Employee Loan Register : From A/c " & mFromAcno & " To " & mToAcno & " As On " & dtpToTrnDate.ToString("dd/MM/yyyy")
                     ' Prints the machine's current date and time, not the working date.
                     CType(clsReport.m_Report.ReportDefinition.ReportObjects.Item("txtWorkingDate"), TextObject).Text = "System Date : " & Today.ToString("dd/MM/yyyy") & " Time : " & TimeOfDay.ToString("HH:mm")
                     CType(clsReport.m_Report.ReportDefinition.ReportObjects.Item("txtuserId"), TextObject).Text = "User Id : " & Userid & "\" & TerminalId
