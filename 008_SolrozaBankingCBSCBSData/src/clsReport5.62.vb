@@ -37,6 +37,7 @@ Partial Public Class clsReport5
 
         Try
             bnkNature = CByte(getBankNature())
+            If strCurrency = "" Then strCurrency = "ALL"
             If bnkNature = 15 AndAlso Not varWorkingDate = mDate Then
                 ' The NPA code is the one recorded on mDate, or else the latest one recorded
                 ' before mDate. Joining to OverDueHistory gives one row per history row, so
@@ -45,8 +46,9 @@ Partial Public Class clsReport5
                                "and acno = a.acno), ")
                 mSQlStr.Append(" (select " & GetIsNullForSQL() & "(npacode,0) from OverDueHistory where acno = a.acno ")
                 mSQlStr.Append(" and trndate = (select max(trndate) from OverDueHistory where trndate < '" & GetDateStringForSQL(mDate, False) & "' and acno = a.acno))) npacode ")
-                mSQlStr.Append(" from accounts a,OverDueHistory O where a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
-                If strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
+                mSQlStr.Append(" from accounts a,OverDueHistory O where 1 = 1")
+                If mOrder = 2 Then mSQlStr.Append(" and a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
+                If mOrder = 2 AndAlso strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
                 mSQlStr.Append(" and a.Acno = o.acno), acBal as (select acno, ")
                 ' Balance on mDate is that day's closing balance. Failing that, it is the opening
                 ' balance of the first later Balances row, and failing that, the account's opening
@@ -57,8 +59,9 @@ Partial Public Class clsReport5
                 mSQlStr.Append("((Select " & GetIsNullForSQL() & "(Openingbalance,0) From Balances b1 where Acno = A.Acno and TrnDate = (Select Min(TrnDate) ")
                 mSQlStr.Append(" From Balances b2 where b1.Acno = b2.Acno and b1.BranchCode = b2.BranchCode and Trndate > '")
                 mSQlStr.Append(GetDateStringForSQL(mDate, False) & "') and BranchCode = A.BranchCode),a.openingbalance)) balance ")
-                mSQlStr.Append(" from accounts a where a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
-                If strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
+                mSQlStr.Append(" from accounts a where 1 = 1")
+                If mOrder = 2 Then mSQlStr.Append(" and a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
+                If mOrder = 2 AndAlso strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
                 mSQlStr.Append(" )")
             End If
             mSQlStr.Append(" Select " & mOrder & " as ReportOrder, c.code as CustNo, case when c.BaseType = 1 then 'Individual' " & _
@@ -144,7 +147,7 @@ Partial Public Class clsReport5
                     Else
                         mSQlStr.Append(" And c.Code Between " & mFromCustno & " and " & mToCustno)
                     End If
-                    mSQlStr.Append(" And C.Code Not In (Select A.CustomerNumber From Accounts A, CashierAccounts CA Where A.AcNo = CA.TellerGLACNo And CA.Status = 0 And CA.Authorised = 0) ")
+                    mSQlStr.Append(" And C.Code Not In (Select " & GetIsNullForSQL() & "(A.CustomerNumber,0) From Accounts A, CashierAccounts CA Where A.AcNo = CA.TellerGLACNo And CA.Status = 0 And CA.Authorised = 0) ")
                     Select Case gender
                         Case 0 'Nothing to do
                         Case 1 'Male
@@ -338,6 +341,9 @@ Partial Public Class clsReport5
                 ' surrounding catch, so a missing object raises an error through LANVOVEXError.
                 CType(clsReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtBank"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("ReportTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = iReportTitle
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return clsReport.m_Report
