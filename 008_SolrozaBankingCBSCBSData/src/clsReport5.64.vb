@@ -256,6 +256,8 @@ Partial Public Class clsReport5
                     CType(objRpt.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtuserid"), TextObject).Text = userid
                 Catch ex As Exception
                 End Try
+            Else
+                blnData = False : GetDebitCashRegister = Nothing : Exit Function
             End If
 
             blnData = True
@@ -316,6 +318,8 @@ Partial Public Class clsReport5
                     CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtuserId"), TextObject).Text = "User Id : " & userid
                 Catch ex As Exception
                 End Try
+            Else
+                blnData = False : GetAdvanceLoanPaymentReport = Nothing : Exit Function
             End If
 
             blnData = True
