@@ -76,7 +76,7 @@ Partial Public Class clsReport5
                     ' filters.
                     strWhere.Append("select a.* into " & strSMSTable & " from Alerts a where ")
                     strWhere.Append("isnull(a.MobileAlert,0) = 1 ")
-                    strWhere.Append(" And convert(varchar(12),A.Entrydate,101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    strWhere.Append(" And convert(datetime,convert(varchar(12),A.Entrydate,101),101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     strWhere.Append(" and A.CustomerNumber between " & mlngStCustNo & " and " & mlngEnCustNo)
                     If alertType > 0 Then
                         strWhere.Append(" And A.AlertType =" & alertType)
@@ -119,12 +119,16 @@ Partial Public Class clsReport5
             Select Case DBType
                 Case Enums.EnumClass.DataBaseTypeEnum.SQLServer
                     ' Unsent rows have no SMSSentDate, and a null never satisfies BETWEEN, so for
-                    ' status 3 this date filter is left off on SQL Server.
+                    ' status 3 this date filter is left off.
                     If iStatus <> 3 Then
-                        strSQL.Append(" And convert(varchar(12),A.SMSSentDate,101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                        strSQL.Append(" And convert(datetime,convert(varchar(12),A.SMSSentDate,101),101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     End If
                 Case Enums.EnumClass.DataBaseTypeEnum.Oracle
-                    strSQL.Append(" And to_char(A.SMSSentDate,'dd-mon-yyyy') Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    If iStatus <> 3 Then
+                        strSQL.Append(" And trunc(A.SMSSentDate) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    Else
+                        strSQL.Append(" And trunc(A.EntryDate) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    End If
             End Select
             If alertType > 0 Then
                 strSQL.Append(" And A.AlertType =" & alertType)
@@ -241,6 +245,7 @@ Partial Public Class clsReport5
                 End Select
                 strSQL.Append(" From " & strSTMTEmailHistoryTable & " SH, BranchMaster BM, AccountType AT, Accounts AM ")
                 strSQL.Append(" Where SH.AcNo = AM.Acno And AM.AcType = AT.Code And AM.BranchCode = BM.Code " & _
+                            " and AM.Basetype = AT.BaseType and AM.currencyCode = AT.CurrencyCode" & _
                             " and AT.Code between " & sAcType & " and " & eAcType)
                 strSQL.Append(" And AM.BranchCode = BM.Code And BM.Code Between " & sBranch & " And " & eBranch)
                 strSQL.Append(" and AM.CustomerNumber between " & mlngStCustNo & " and " & mlngEnCustNo)
@@ -250,9 +255,9 @@ Partial Public Class clsReport5
                 End If
                 Select Case iStatus
                     Case 1
-                        strSQL.Append("  And " & IsNullFunctionForSQL & "(SH.Status,0) = 0 ")
+                        strSQL.Append("  And " & IsNullFunctionForSQL & "(SH.Status,1) = 0 ")
                     Case 2
-                        strSQL.Append(" And " & IsNullFunctionForSQL & "(SH.Status,0) = 1 ")
+                        strSQL.Append(" And " & IsNullFunctionForSQL & "(SH.Status,1) <> 0 ")
                     Case 3
 
                     Case 4
