@@ -62,7 +62,7 @@ Partial Public Class clsReport5
                     strDbNameMOBILE = "#SMS" & Now.ToString("hhmmssff") & Int(Rnd() * 1000) & TerminalId
                     stb.Append("select a.* into " & strDbNameMOBILE & " from Alerts a where ")
                     stb.Append("isnull(a.MobileAlert,0) = 1 ")
-                    stb.Append(" And convert(varchar(12),A.Entrydate,101) " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    stb.Append(" And dateadd(dd,datediff(dd,0,A.Entrydate),0) " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     stb.Append(" and A.CustomerNumber between " & mlngStCustNo & " and " & mlngEnCustNo)
                     If alertType > 0 Then
                         stb.Append(" and A.Alerttype=" & alertType)
@@ -91,9 +91,9 @@ Partial Public Class clsReport5
                     stb.Append(" Select distinct nvl(A.SMSSentDate,a.entrydate) As TrnDate,BM.Code BrCode, BM.Name As BranchName, AT.AlphaCode As AccountType,  ")
                     stb.Append(" A.CustomerNumber,A.Acno,AP.Descr AlertType,'Y' MobileAlert,'N' EmailAlert,'N' EStateAlert, ")
                     stb.Append(" A.MobileNumber,A.Message MMessage,Case nvl(A.SentStatus,2) When 1 Then 'Successfull' when 0 then 'Failed' when 2 then 'Not Yet Send' End MStatus, ")
-                    ' TO_NCHAR gives the Oracle placeholder columns an explicit character type for
-                    ' the union.
-                    stb.Append(" TO_NCHAR('') EmailAddress,TO_NCHAR('') EmailSentDate,TO_NCHAR('') ESentStatus ,TO_NCHAR('') SentRemarks ,TO_NCHAR('') EStatementDate,TO_NCHAR('') EStatementSendDate,TO_NCHAR('') EStatementStatus ")
+                    ' NULL placeholders (typed as DATE for date columns) let the Oracle union take
+                    ' each column's type from the other branches.
+                    stb.Append(" NULL EmailAddress,CAST(NULL AS DATE) EmailSentDate,NULL ESentStatus ,NULL SentRemarks ,CAST(NULL AS DATE) EStatementDate,CAST(NULL AS DATE) EStatementSendDate,NULL EStatementStatus ")
 
             End Select
 
@@ -125,7 +125,7 @@ Partial Public Class clsReport5
                 Case 1
                     stb.Append(" And " & ISNULL_FUNC & "(A.SentStatus,0) = 1")
                 Case 2
-                    stb.Append(" And " & ISNULL_FUNC & "(A.SentStatus,0) = 0")
+                    stb.Append(" And A.SentStatus = 0")
                 Case 3
                     ' Not-yet-sent must test for NULL directly, because wrapping SentStatus in the
                     ' null function with 0 would turn unsent rows into failed ones.
@@ -139,10 +139,10 @@ Partial Public Class clsReport5
                     ' Unsent alerts have no SMSSentDate, so on SQL Server the sent-date range is
                     ' left out for status 3.
                     If iStatus <> 3 Then
-                        stb.Append(" And convert(varchar(12),A.SMSSentDate,101) " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                        stb.Append(" And dateadd(dd,datediff(dd,0,isnull(A.SMSSentDate,A.Entrydate)),0) " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     End If
                 Case DataBaseTypeEnum.Oracle
-                    stb.Append(" And to_char(A.SMSSentDate,'dd-mon-yyyy') " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                    stb.Append(" And trunc(nvl(A.SMSSentDate,A.Entrydate)) " & "Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
             End Select
 
             stb.Append(" Union All ")
@@ -187,8 +187,8 @@ Partial Public Class clsReport5
 
                     stb.Append("  Select distinct  A.EntryDate As TrnDate,BM.Code BrCode, BM.Name As BranchName, AT.AlphaCode As AccountType, ")
                     stb.Append(" A.CustomerNumber,A.Acno,AP.Descr AlertType,'N' MobileAlert,'Y' EmailAlert,'N' EStateAlert, ")
-                    stb.Append(" A.MobileNumber,A.Message MMessage,TO_NCHAR('') MStatus,A.email EmailAddress,A.EmailSentDate EmailSentDate,Case When A.EmailSentDate is null Then 'Not Yet Send' Else 'Successfull' End ESentStatus ,EmailSubject SentRemarks ,")
-                    stb.Append(" TO_NCHAR('') EStatementDate,TO_NCHAR('') EStatementSendDate,TO_NCHAR('') EStatementStatus ")
+                    stb.Append(" A.MobileNumber,A.Message MMessage,NULL MStatus,A.email EmailAddress,A.EmailSentDate EmailSentDate,Case When A.EmailSentDate is null Then 'Not Yet Send' Else 'Successfull' End ESentStatus ,EmailSubject SentRemarks ,")
+                    stb.Append(" CAST(NULL AS DATE) EStatementDate,CAST(NULL AS DATE) EStatementSendDate,NULL EStatementStatus ")
 
             End Select
 
@@ -260,8 +260,8 @@ Partial Public Class clsReport5
                         str2.Length = 0
 
                         stb.Append(" Select SH.StatementDate As TrnDate,BM.Code BrCode, BM.Name As BanchName, AT.AlphaCode As AccountType, ")
-                        stb.Append(" AM.CustomerNumber,AM.Acno,TO_NCHAR('') AlertType,'N' MobileAlert,'N' EmailAlert,'Y' EStateAlert, ")
-                        stb.Append(" TO_NCHAR('') MobileNumber,TO_NCHAR('') MMessage,TO_NCHAR('') MStatus, TO_NCHAR('') EmailAddress,TO_NCHAR('') EmailSentDate,TO_NCHAR('') ESentStatus ,TO_NCHAR('') SentRemarks,")
+                        stb.Append(" AM.CustomerNumber,AM.Acno,NULL AlertType,'N' MobileAlert,'N' EmailAlert,'Y' EStateAlert, ")
+                        stb.Append(" NULL MobileNumber,NULL MMessage,NULL MStatus, NULL EmailAddress,CAST(NULL AS DATE) EmailSentDate,NULL ESentStatus ,NULL SentRemarks,")
                         stb.Append(" SH.StatementDate EStatementDate,nvl(SH.EmailSenddate,SH.StatementDate) EStatementSendDate,Case nvl(SH.Status,1) When 0 Then 'Successfull' Else 'Failed' End EStatementStatus ")
                 End Select
 
@@ -283,9 +283,9 @@ Partial Public Class clsReport5
                     Case 3
                     Case 4
                     Case 1
-                        stb.Append("  And " & ISNULL_FUNC & "(SH.Status,0) = 0 ")
+                        stb.Append("  And " & ISNULL_FUNC & "(SH.Status,1) = 0 ")
                     Case 2
-                        stb.Append(" And " & ISNULL_FUNC & "(SH.Status,0) = 1 ")
+                        stb.Append(" And " & ISNULL_FUNC & "(SH.Status,1) <> 0 ")
                 End Select
 
             End If
@@ -399,6 +399,9 @@ Partial Public Class clsReport5
             ' that mZeroTrn can show them.
             Qry = "insert into #tmp2 (agent,branchcode,acno) select d.agent,d.branchcode,d.acno from DepositMaster d" &
                 " where d.Agent not in (select agent from #tmp2)"
+            If Not (mBranchCode = HOBRANCHCODE) Then
+                Qry = Qry & " and d.branchcode=" & mBranchCode
+            End If
             ExecuteQuery(Qry, False, 180)
 
             ' This index serves the correlated balance subqueries that follow.
