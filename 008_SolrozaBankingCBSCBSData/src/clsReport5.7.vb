@@ -143,7 +143,7 @@ Partial Public Class clsReport5
                             ElseIf mintScrollRep = 28 Then
                                 CType(ocrReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtRepTitle"), TextObject).Text = strHead & ", As on Date " & mWorkingDate.ToString("dd/MM/yyyy")
                                 CType(ocrReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("Text1"), TextObject).Text = "Part-With Dt."
-                                CType(ocrReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text3"), TextObject).Text = "Pre-Mat Amt"
+                                CType(ocrReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text3"), TextObject).Text = "Part-With Amt"
                             End If
 
                         Catch ex As Exception
