@@ -149,7 +149,7 @@ Partial Public Class clsReport5
             Return mCrystalReport.m_Report
 
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "GetInterBranchGLRep", g_modName, True)
         Finally
             mDtTable = Nothing
             mCrystalReport = Nothing
