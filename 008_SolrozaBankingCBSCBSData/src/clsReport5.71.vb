@@ -225,14 +225,14 @@ Partial Public Class clsReport5
 
                             sSQL.Append("(Select FinalGroupCode, SubGroupCode, g.Acno, Name, ClearBalance,c2.closingbalance column2,c3.closingbalance column3,c4.closingbalance column4,c5.closingbalance column5 From ")
                             sSQL.Append(" glheadfinalmapping d, GLPL g, accounts a  ")
-                            ' Max(TrnDate) is taken over the whole Balances table, not per account
-                            ' or branch. An account with no row on that exact day gets a null,
+                            ' Max(TrnDate) is taken per account and branch. An account with no row
+                            ' on or before that day gets a null,
                             ' which GetIsNullForSQL turns into 0.
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And BranchCode = " & HOBRANCHCODE & ") c2 on a.acno = c2.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And BranchCode = " & HOBRANCHCODE & ") c3 on a.acno = c3.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And BranchCode = " & HOBRANCHCODE & ") c4 on a.acno = c4.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And BranchCode = " & HOBRANCHCODE & ") c5 on a.acno = c5.acno ")
-                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and x.Branchcode =g.BranchCode ) d ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c2 on a.acno = c2.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c3 on a.acno = c3.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c4 on a.acno = c4.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c5 on a.acno = c5.acno ")
+                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & HOBRANCHCODE & " ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             ' ProfitLoss reads balance sheet types 1, 2 and 5, and anything else
                             ' reads types 3 and 4.
@@ -271,11 +271,11 @@ Partial Public Class clsReport5
                             ' balance.
                             sSQL.Append("(Select  FinalGroupCode, SubGroupCode, g.Acno, Name, g.closingbalance as ClearBalance,c2.closingbalance column2,c3.closingbalance column3,c4.closingbalance column4,c5.closingbalance column5 From ")
                             sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a  ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And BranchCode = " & pBrCode & ") c2 on c2.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And BranchCode = " & pBrCode & ") c3 on c3.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And BranchCode = " & pBrCode & ") c4 on c4.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And BranchCode = " & pBrCode & ") c5 on c5.acno = a.acno ")
-                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and x.Branchcode =g.BranchCode ) d ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And b1.BranchCode = " & pBrCode & ") c2 on c2.acno = a.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And b1.BranchCode = " & pBrCode & ") c3 on c3.acno = a.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And b1.BranchCode = " & pBrCode & ") c4 on c4.acno = a.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And b1.BranchCode = " & pBrCode & ") c5 on c5.acno = a.acno ")
+                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & pBrCode & " ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
                             If bnkNature = BankNatureEnum.CoOperativeBank Then
@@ -387,9 +387,9 @@ Partial Public Class clsReport5
                             ' strTripleColumnDate stays empty throughout this method, so this
                             ' subquery always reads balances at dtPrYearDate. The result lands in
                             ' ClosingBalance, which is the previous-year column.
-                            sSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join (Select Acno, ClosingBalance,BranchCode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,BranchCode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And BranchCode = " & HOBRANCHCODE & ") au on a.acno = au.acno ")
-                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and x.Branchcode =g.BranchCode  ) d ")
+                            sSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join (Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") au on a.acno = au.acno ")
+                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & HOBRANCHCODE & "  ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ")")
 
@@ -418,9 +418,9 @@ Partial Public Class clsReport5
                             sSQL.Append("Left Outer join ")
 
                             sSQL.Append("(Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, Name, g.closingbalance as ClearBalance,au.closingbalance auditedbalance From ")
-                            sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join (Select Acno, ClosingBalance,branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select Acno, ClosingBalance,branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And BranchCode = " & pBrCode & ") au on au.acno = a.acno ")
-                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and x.Branchcode =g.BranchCode) d ")
+                            sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join (Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
+                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And b1.BranchCode = " & pBrCode & ") au on au.acno = a.acno ")
+                            sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and g.BranchCode = " & pBrCode & ") d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
                             If bnkNature = BankNatureEnum.CoOperativeBank Then
@@ -524,11 +524,11 @@ Partial Public Class clsReport5
                 If pConsoleCurrency.Trim <> "" Then
 
                     ' The converted amount is divided by the consolidation currency's NotRate for
-                    ' the same date. If that currency has no row in the rate table, the subquery
-                    ' yields null and the figure becomes 0 through the outer null check. For
+                    ' the same date. If that currency has no row in the rate table, a divisor of 1
+                    ' is used and the figure stays as it is. For
                     ' example, 13250 at a NotRate of 132.5 gives 100.
-                    strQuery = " Update " & sTmpTable & " Set ClosingBalance = " & GetIsNullForSQL & "(ClosingBalance / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strCurrPreYearDtmTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtPrYearDate, False) & "'),0), " & _
-                                "ClearBalance = " & GetIsNullForSQL & "(ClearBalance / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strCurrTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate, False) & "'),0),AuditedBalance = " & GetIsNullForSQL & "(AuditedBalance / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strAuditedDtmTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtAuditedDate, False) & "'),0) "
+                    strQuery = " Update " & sTmpTable & " Set ClosingBalance = " & GetIsNullForSQL & "(ClosingBalance / " & GetIsNullForSQL & "((Select NotRate From " & strCurrPreYearDtmTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtPrYearDate, False) & "'),1),0), " & _
+                                "ClearBalance = " & GetIsNullForSQL & "(ClearBalance / " & GetIsNullForSQL & "((Select NotRate From " & strCurrTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate, False) & "'),1),0),AuditedBalance = " & GetIsNullForSQL & "(AuditedBalance / " & GetIsNullForSQL & "((Select NotRate From " & strAuditedDtmTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtAuditedDate, False) & "'),1),0) "
 
                     ExecuteQuery(strQuery, False, 180)
 
@@ -546,6 +546,7 @@ Partial Public Class clsReport5
 
                     ExecuteQuery(strQuery, True, 180)
                 Else
+                    If pGLPL = EnumClass.Statement.BalanceSheet AndAlso mReportOption = EnumClass.ReportOption.TripleColumn Then
                     strQuery = " Update " & sTmpTable & " Set ClearBalance = T.ClearBalance * C.NotRate, column2 = T.column2 * C2.NotRate, column3 = T.column3 * C3.NotRate, column4 = T.column4 * C4.NotRate, column5 = T.column5 * C5.NotRate " & _
                                                             " From " & sTmpTable & " T, Accounts A, " & strCurrTable & " C," & strTmpColumn2 & " c2," & strTmpColumn3 & " C3," & strTmpColumn4 & " c4," & strTmpColumn5 & " C5 " & _
                                                             "Where T.AcNo = A.AcNo And A.CurrencyCode = C.Code And A.CurrencyCode = C2.Code " & _
@@ -553,22 +554,23 @@ Partial Public Class clsReport5
 
 
                     ExecuteQuery(strQuery, False, 180)
+                    End If
                 End If
 
-                If pConsoleCurrency.Trim <> "" Then
+                If pConsoleCurrency.Trim <> "" AndAlso pGLPL = EnumClass.Statement.BalanceSheet AndAlso mReportOption = EnumClass.ReportOption.TripleColumn Then
 
 
-                    strQuery = " Update " & sTmpTable & " Set ClearBalance = " & GetIsNullForSQL & "(ClearBalance / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strCurrTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate, False) & "'),0), " & _
-                        "column2 = " & GetIsNullForSQL & "(column2 / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strTmpColumn2 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn2, False) & "'),0), " & _
-                               "column3 = " & GetIsNullForSQL & "(column3/ (Select " & GetIsNullForSQL & "(NotRate,1) From " & strTmpColumn3 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn3, False) & "'),0),  " & _
-                               "column4 = " & GetIsNullForSQL & "(column4 / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strTmpColumn4 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn4, False) & "'),0),  " & _
-                               "column5 = " & GetIsNullForSQL & "(column5 / (Select " & GetIsNullForSQL & "(NotRate,1) From " & strTmpColumn5 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColomn5, False) & "'),0) "
+                    strQuery = " Update " & sTmpTable & " Set ClearBalance = " & GetIsNullForSQL & "(ClearBalance / " & GetIsNullForSQL & "((Select NotRate From " & strCurrTable & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate, False) & "'),1),0), " & _
+                        "column2 = " & GetIsNullForSQL & "(column2 / " & GetIsNullForSQL & "((Select NotRate From " & strTmpColumn2 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn2, False) & "'),1),0), " & _
+                               "column3 = " & GetIsNullForSQL & "(column3/ " & GetIsNullForSQL & "((Select NotRate From " & strTmpColumn3 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn3, False) & "'),1),0),  " & _
+                               "column4 = " & GetIsNullForSQL & "(column4 / " & GetIsNullForSQL & "((Select NotRate From " & strTmpColumn4 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColumn4, False) & "'),1),0),  " & _
+                               "column5 = " & GetIsNullForSQL & "(column5 / " & GetIsNullForSQL & "((Select NotRate From " & strTmpColumn5 & " Where Code = '" & pConsoleCurrency.Replace("'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtmColomn5, False) & "'),1),0) "
 
                     ExecuteQuery(strQuery, False, 180)
 
                 End If
             End If
-            ' Only ClosingBalance and ClearBalance are scaled. In thousands, 2,345,000 becomes
+            ' Every balance column of the temp table is scaled. In thousands, 2,345,000 becomes
             ' 2345. Any other pFiguresIn value leaves the divisor at 1, and no update runs.
             pDivisor = 1
             If pFiguresIn = EnumClass.FiguresIn.Thousands Then
@@ -578,7 +580,11 @@ Partial Public Class clsReport5
             End If
 
             If pDivisor > 1 Then
-                strQuery = " Update " & sTmpTable & " Set ClosingBalance = ClosingBalance /" & pDivisor & ", ClearBalance = Clearbalance /" & pDivisor
+                If pGLPL = EnumClass.Statement.BalanceSheet AndAlso mReportOption = EnumClass.ReportOption.TripleColumn Then
+                    strQuery = " Update " & sTmpTable & " Set ClearBalance = Clearbalance /" & pDivisor & ", column2 = column2 /" & pDivisor & ", column3 = column3 /" & pDivisor & ", column4 = column4 /" & pDivisor & ", column5 = column5 /" & pDivisor
+                Else
+                    strQuery = " Update " & sTmpTable & " Set ClosingBalance = ClosingBalance /" & pDivisor & ", ClearBalance = Clearbalance /" & pDivisor & ", auditedbalance = auditedbalance /" & pDivisor
+                End If
 
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ExecuteQuery(strQuery, True, 180)
