@@ -365,6 +365,9 @@ Partial Public Class clsReport5
                         Catch ex As Exception
                         End Try
                 End Select
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return clsobj.m_Report
