@@ -42,8 +42,8 @@ Partial Public Class clsReport5
             ' The template must contain text objects named txtBankName and txtRepTitle. A missing
             ' name or a non-text object makes the lookup or the cast throw.
             CType(objReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
-            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Registration List From " & StDate.ToShortDateString.ToString & _
-                "  To  " & EnDate.ToShortDateString.ToString & " As On " & WorkingDate.ToShortDateString.ToString
+            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Registration List" & If(IsNothing(StDate), "", " From " & CDate(StDate).ToShortDateString & _
+                "  To  " & CDate(EnDate).ToShortDateString) & " As On " & WorkingDate.ToShortDateString.ToString
             dtResult = OpenDataTable(strSQL, "", True)
             ' An empty result returns Nothing with blnData False, so callers can tell "no rows"
             ' from a report.
@@ -107,8 +107,8 @@ Partial Public Class clsReport5
             End If
 
             CType(objReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
-            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Registration List From " & StDate.ToShortDateString.ToString & _
-                "  To  " & EnDate.ToShortDateString.ToString & " As On " & WorkingDate.ToShortDateString.ToString
+            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Registration List" & If(IsNothing(StDate), "", " From " & CDate(StDate).ToShortDateString & _
+                "  To  " & CDate(EnDate).ToShortDateString) & " As On " & WorkingDate.ToShortDateString.ToString
             dtResult = OpenDataTable(strSQL, "", True)
             If dtResult.Rows.Count <= 0 Then
                 blnData = False
@@ -165,8 +165,8 @@ Partial Public Class clsReport5
             End If
 
             CType(objReport.m_Report.ReportDefinition.ReportObjects("txtBankName"), TextObject).Text = gStrRepHeader
-            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Transaction List From " & StDate.ToShortDateString.ToString & _
-                "  To  " & EnDate.ToShortDateString.ToString & " As On " & WorkingDate.ToShortDateString.ToString
+            CType(objReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Portfolio Transaction List" & If(IsNothing(StDate), "", " From " & CDate(StDate).ToShortDateString & _
+                "  To  " & CDate(EnDate).ToShortDateString) & " As On " & WorkingDate.ToShortDateString.ToString
             dtResult = OpenDataTable(strSQL, "", True)
             If dtResult.Rows.Count <= 0 Then
                 blnData = False
