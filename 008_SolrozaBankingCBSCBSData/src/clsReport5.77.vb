@@ -76,6 +76,8 @@ Partial Public Class clsReport5
                 ' blndata before printing.
                 If dtReport.Rows.Count = 0 Then
                     blndata = False
+                    GetReport.m_Report.Close()
+                    GetReport.m_Report.Dispose()
                     Return Nothing
                 End If
             End If
