@@ -46,7 +46,7 @@ Inherits clsCommon
                     ' matches nothing, which ends in blndata False.
                     strSQL = strSQL & " and b.branchcode  between " & mfromBranch & " and " & mToBranch & " and trndate between '" & GetDateStringForSQL(stDate) & "' and '" & GetDateStringForSQL(EnDate) & "' "
                 Else
-                    strSQL = " select b.branchcode,m.Name,entrytime,u.Code,u.alphacode,(select to_char(u.Code) + '-' + u.alphacode from BranchDayEnd c,users u where c.opr =u.code and c.trndate=b.trndate and c.branchcode = 9999) as DBUser from BranchDayEnd b,users u,branchmaster m where b.BranchCode =m.code and b.opr =u.code "
+                    strSQL = " select b.branchcode,m.Name,entrytime,u.Code,u.alphacode,(select to_char(u.Code) || '-' || u.alphacode from BranchDayEnd c,users u where c.opr =u.code and c.trndate=b.trndate and c.branchcode = 9999) as DBUser from BranchDayEnd b,users u,branchmaster m where b.BranchCode =m.code and b.opr =u.code "
                     strSQL = strSQL & " and b.branchcode  between " & mfromBranch & " and " & mToBranch & " and trndate between '" & GetDateStringForSQL(stDate) & "' and '" & GetDateStringForSQL(EnDate) & "' "
                 End If
             Else
@@ -175,7 +175,7 @@ Inherits clsCommon
                     strSql += " clearbalance as Principle, "
                     ' USD value = balance × account-currency notrate / USD notrate, with a missing
                     ' rate taken as 1. For example, 1000 × 2 / 4 = 500.
-                    strSql += " ((clearbalance * (select isnull(notrate,1) from currency where code = a.currencycode))/(select isnull(notrate,1) from currency where code='usd')) PtincipleUSD, "
+                    strSql += " ((clearbalance * (select isnull(notrate,1) from currency where code = a.currencycode))/(select isnull(notrate,1) from currency where code='usd')) PrincipleUSD, "
 
                 Else
                     strSql = strSql + " isnull((select top 1 closingbalance from balances where acno=a.acno and trndate='" & GetDateStringForSQL(mgetDate) & "'), " & _
@@ -336,7 +336,7 @@ Inherits clsCommon
 
                         DropTableExist(tempTable)
 
-                        strsql = " Create Table " & tempTable & " AS " & StrQry & " where Status =0 and Authorised =1 " & strCrDr & " and transactioncode between " & fromBrCode & " and " & ToBrCode & " and TrnDate between '" & GetDateStringForSQL(mfromDate) & "' and '" & GetDateStringForSQL(mtoDate) & "' and actype between " & pFromAcType & " and " & pToAcType & " and acno between " & stAcNo & " and " & EnAcNo & ""
+                        strsql = " Create Table " & tempTable & " AS select * from " & StrQry & " where Status =0 and Authorised =1 " & strCrDr & " and transactioncode between " & fromBrCode & " and " & ToBrCode & " and TrnDate between '" & GetDateStringForSQL(mfromDate) & "' and '" & GetDateStringForSQL(mtoDate) & "' and actype between " & pFromAcType & " and " & pToAcType & " and acno between " & stAcNo & " and " & EnAcNo & ""
 
                         ExecuteQuery(strsql, True)
 
