@@ -88,7 +88,6 @@ Partial Public Class clsReport5
                         strRepQry.Append("'" & GetDateStringForSQL(mvarStDate, False) & "'")
                         strRepQry.Append(" and ")
                         strRepQry.Append("'" & GetDateStringForSQL(mvarEnDate, False) & "'")
-                        strRepQry.Append(" and a.acno between " & mdblStAcNo & " and " & mdblEndAcNo)
                         strRepQry.Append(" and a.closingdate between ")
                         strRepQry.Append("'" & GetDateStringForSQL(mvarStDate, False) & "'")
                         strRepQry.Append(" and ")
