@@ -22,6 +22,8 @@ Partial Public Class clsReport5
         Dim ToDate As String = ""
         Try
             If clsCallReport.GetReport(13658, 1, True) = False Then
+                blndata = False
+                Return Nothing
             Else
                 FromDate = GetDateStringForSQL(Stdate, False)
                 ToDate = GetDateStringForSQL(EnDate, False)
@@ -68,7 +70,7 @@ Partial Public Class clsReport5
                 ' The left outer join keeps cards with no qualifying usage. Their utilisedamount
                 ' is null and adds nothing to the sum, but they are still counted in noofaccounts.
                 strQry = strQry + " inner join CustomerTypeControl ct on c.basetype = ct.basetype and c.customertype = ct.customertype " + _
-                        " left outer join " + strTrnUtilisedAmt + "  m on cc.acno = m.acno " + _
+                        " left outer join (select acno,sum(utilisedamount) utilisedamount from " + strTrnUtilisedAmt + " group by acno) m on cc.acno = m.acno " + _
                         " group by c.customertype,ct.description "
                 strQry = strQry + " order by c.customertype "
                 rsTemp = OpenDataTable(strQry, "", True)
@@ -114,6 +116,8 @@ Partial Public Class clsReport5
         Dim clsCallReport As New clsCallReport
         Try
             If clsCallReport.GetReport(13661, 1, True) = False Then
+                blnData = False
+                Return Nothing
             Else
                 If rs IsNot Nothing Then
                     If rs.Rows.Count = 0 Then
