@@ -166,6 +166,8 @@ Partial Public Class clsReport5
             ' callers should check blndata.
             If dtResult.Rows.Count <= 0 Then
                 blndata = False
+                creptSql.m_Report.Close()
+                creptSql.m_Report.Dispose()
                 Return Nothing
             Else
                 creptSql.m_Report.Database.Tables(0).SetDataSource(dtResult)
@@ -270,6 +272,8 @@ Partial Public Class clsReport5
             ' When no rows are found, blndata is set to False and Nothing is returned.
             If dtList.Rows.Count <= 0 Then
                 blndata = False
+                objCallReport.m_Report.Close()
+                objCallReport.m_Report.Dispose()
                 Return Nothing
 
             Else
