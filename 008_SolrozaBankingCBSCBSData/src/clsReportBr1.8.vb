@@ -89,6 +89,7 @@ Partial Public Class ClsReportBr1
 
                 With objReport.m_Report
 
+                    objReport.m_Report.Database.Tables(0).SetDataSource(Dt)
                     ' Any failure while filling titles and labels is swallowed, so the report is
                     ' still returned with whatever text was set before the error.
                     Try
@@ -134,7 +135,6 @@ Partial Public Class ClsReportBr1
                             End If
 
                         End If
-                        objReport.m_Report.Database.Tables(0).SetDataSource(Dt)
                         CType(.ReportDefinition.ReportObjects("Text2"), cr.TextObject).Text = gStrRepHeader
                         ' Str puts a leading space before a non-negative number, and Trim removes
                         ' it.
@@ -275,17 +275,16 @@ Partial Public Class ClsReportBr1
                             Try
                                 ' Worked example with cOpBal 1000, cCrCash 300, cDrCash 200:
                                 ' OpenBal shows 700, CreditAmt 1000, DebitAmt 900 (700 + 200), and
-                                ' CloseBal 700 (900 - 200). Math.Abs drops the sign, so a negative
+                                ' CloseBal 800 (1000 - 200). Math.Abs drops the sign, so a negative
                                 ' balance prints as a positive figure.
                                 CType(.ReportDefinition.Areas("Area3").Sections(0).ReportObjects("OpenBal"), cr.TextObject).Text = Math.Abs(cOpBal - cCrCash).ToString("##########0.00")
                                 CType(.ReportDefinition.Areas("Area3").Sections(0).ReportObjects("CreditAmt"), cr.TextObject).Text = Math.Abs(cOpBal).ToString("##########0.00")
                                 DebitAmt = ((cOpBal - cCrCash) + (cDrCash))
                                 CType(.ReportDefinition.Areas("Area3").Sections(0).ReportObjects("DebitAmt"), cr.TextObject).Text = CDec(Math.Abs(DebitAmt)).ToString("##########0.00")
-                                ' Subtracting cDrCash after adding it leaves cOpBal - cCrCash, so
-                                ' CloseBal always shows the same magnitude as OpenBal. DebitAmt is
+                                ' CloseBal is cOpBal less cDrCash. DebitAmt is
                                 ' a Double, so the Decimal inputs pass through floating point
                                 ' before CDec converts them back.
-                                DebitAmt = DebitAmt - CDbl(cDrCash)
+                                DebitAmt = CDbl(cOpBal) - CDbl(cDrCash)
                                 CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("CloseBal"), cr.TextObject).Text = CDec(Math.Abs(DebitAmt)).ToString("##########0.00")
                             Catch ex As Exception
                             End Try
@@ -316,7 +315,7 @@ Partial Public Class ClsReportBr1
                                 CType(.ReportDefinition.Areas("Area3").Sections(0).ReportObjects("CreditAmt"), cr.TextObject).Text = Math.Abs(cOpBal).ToString("##########0.00")
                                 DebitAmt = ((cOpBal - cCrCash) + (cDrCash))
                                 CType(.ReportDefinition.Areas("Area3").Sections(0).ReportObjects("DebitAmt"), cr.TextObject).Text = CDec(Math.Abs(DebitAmt)).ToString("##########0.00")
-                                DebitAmt = DebitAmt - CDbl(cDrCash)
+                                DebitAmt = CDbl(cOpBal) - CDbl(cDrCash)
                                 CType(.ReportDefinition.Areas("Area1").Sections(0).ReportObjects("CloseBal"), cr.TextObject).Text = CDec(Math.Abs(DebitAmt)).ToString("##########0.00")
                             Catch ex As Exception
 
