@@ -180,7 +180,7 @@ Partial Public Class ClsReportHO
                     "Conversion Allowed From Scheme To Scheme : " & IIf(Val(RsCur.Item("ConversionAllows") & "") = 1, "Y", "N")
             StringToRs(rs, sRow)
             sRow = "Allow To Renew Deposit (By Party Demand) : " & IIf(Val(RsCur.Item("RenewDepositAfterMaturity") & "") = 1, "Y", "N") & GetSpace(5) & _
-                    "Auto Renew Deposit (By Bank Demand) : " & IIf(Val(RsCur.Item("NoofAutomaticRenewal") & "") = 1, "Y", "N")
+                    "Auto Renew Deposit (By Bank Demand) : " & IIf(Val(RsCur.Item("NoofAutomaticRenewal") & "") > 0, "Y", "N")
             StringToRs(rs, sRow)
             sRow = "Renewal After Day From Maturity Date : " & RsCur("RenewDepositAfterMaturity")
             StringToRs(rs, sRow)
@@ -280,9 +280,9 @@ Partial Public Class ClsReportHO
             i = 7
             sRow = "Withdrawal After This Month After A/c Open Date : " & GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth1") & "", 0, 2) & "," & _
                     GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth2") & "", 0, 2) & "," & _
-                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth1") & "", 0, 3) & "," & _
-                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth1") & "", 0, 4) & "," & _
-                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth1") & "", 0, 5)
+                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth3") & "", 0, 3) & "," & _
+                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth4") & "", 0, 4) & "," & _
+                    GetNumStr(RsCur.Item("RDwithdrawalAfterThisMonth5") & "", 0, 5)
             StringToRs(rs, sRow)
             ' The five withdrawal percentage columns are printed as one comma-separated list, in
             ' column order 1 to 5.
@@ -301,8 +301,8 @@ Partial Public Class ClsReportHO
             sRow = "Max Withdrawal No Of Installment There In : " & GetNumStr(RsCur.Item("MaxWithdrawalInstallment1") & "", 0, 3) & "," & _
                     GetNumStr(RsCur.Item("MaxWithdrawalInstallment2") & "", 0, 3) & "," & _
                     GetNumStr(RsCur.Item("MaxWithdrawalInstallment3") & "", 0, 3) & "," & _
-                    GetNumStr(RsCur.Item("MaxWithdrawalInstallment1") & "", 0, 4) & "," & _
-                    GetNumStr(RsCur.Item("MaxWithdrawalInstallment1") & "", 0, 5)
+                    GetNumStr(RsCur.Item("MaxWithdrawalInstallment4") & "", 0, 4) & "," & _
+                    GetNumStr(RsCur.Item("MaxWithdrawalInstallment5") & "", 0, 5)
             StringToRs(rs, sRow)
             sRow = "Default Statement Type : " & IIf(Val(RsCur.Item("DefStmtType") & "") = 1, "Y", "N") & GetSpace(3) & _
                     "Defrault Statement Frequency : " & IIf(Val(RsCur.Item("DefStmtFreq") & "") = 1, "Y", "N") & GetSpace(3) & _
@@ -383,6 +383,7 @@ Partial Public Class ClsReportHO
             StringToRs(rs, sRow)
             ' Each receipt field is added only when its column is not null. The alpha code part is
             ' appended to sRow, so it follows the GL account part on the same line.
+            sRow = ""
             If Not IsDBNull(RsCur.Item("ReceiptGLAccountNo")) Then
                 sRow = "Receipt Stock Maintain GL A/c : " & GetNumStr(RsCur.Item("ReceiptGLAccountNo") & "", 0, 15) & GetSpace(5)
             End If
