@@ -603,7 +603,9 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
                 "   from customer c  left outer join customerdocreceived  cdr on c.code = cdr.custid ,  " & _
                 " (select co.Descr as countryname,co.code from cities c, states s ,country co  " & _
                 " where c.state = s.code And s.countryCode = co.code  and c.Code = " & mCityCode & " ) cont" & _
-                "   where nvl(c.status,0) = 0 And nvl(c.authorised,0) = 0 " + strCustStatus
+                "   where c.OpenDate between '" & GetDateStringForSQL(frmDate, False) & "'" _
+                & " and '" & GetDateStringForSQL(toDate, False) & "'" _
+                & " and nvl(c.status,0) = 0 And nvl(c.authorised,0) = 0 " + strCustStatus
                 If frmCust > 0 AndAlso toCUst > 0 Then
                     strSql = strSql & " and c.code between " & frmCust & " and " & toCUst
                 End If
@@ -646,9 +648,12 @@ Public Function getCustomerDocumentReceived(ByRef BlnData As Boolean, ByVal Cust
                     If IsNothing(obj.m_Report.Subreports("DocumentDetails")) Then
                     Else
                         ' A placeholder row gives the subreport at least one row. It needs a
-                        ' CustId column, which this table only has when it was loaded from
+                        ' CustId column, which is added when the table was not loaded from
                         ' DocumentReceiveMain on the ACCESS path.
                         If IsNothing(rsCustDocReceived) OrElse rsCustDocReceived.Rows.Count <= 0 Then
+                            If Not rsCustDocReceived.Columns.Contains("CustId") Then
+                                rsCustDocReceived.Columns.Add("CustId", GetType(Integer))
+                            End If
                             dRow = rsCustDocReceived.NewRow
                             dRow("CustId") = 0
                             rsCustDocReceived.Rows.Add(dRow)
