@@ -43,7 +43,7 @@ Partial Public Class ClsReportHO
                 mstrSelQuery = " select clg.*,b.name as brname , bk.name as bankname,clg.citycode , c.name as cityname  " &
                             " from clearingbranches clg, branchmaster b , ClearingBanks bk , cities c  " &
                             " where clg.branchcode = b.code And clg.bankcode = bk.code And clg.citycode = c.code  " &
-                            "and clg.citycode = bk.citycode and clg.branchcode  between " & frmBranch & " and " & toBranch & " and clg.citycode between " & frmCity & " and " & toCity
+                            "and clg.citycode = bk.citycode and clg.branchcode  between " & frmBranch & " and " & toBranch & " and clg.citycode between " & frmCity & " and " & toCity & mAddQuery
                 AddToLog("getClearingBranchesHO", mstrSelQuery)
                 rset = OpenDataTable(mstrSelQuery, "", True)
                 ' The data source is bound before the header text is set.
@@ -89,10 +89,10 @@ Partial Public Class ClsReportHO
         Try
 
             If ReportDoc.GetReport(9028, RptFileTypeEnum.PDF, True) = True Then
-                ReportDoc.m_Report.Database.Tables(0).SetDataSource(rset)
+                ReportDoc.m_Report.Database.Tables(0).SetDataSource(dt)
                 Try
                     ' The loan-details subreport is bound to the same table as the main report.
-                    ReportDoc.m_Report.Subreports("rptLoanDetails").Database.Tables(0).SetDataSource(rset)
+                    ReportDoc.m_Report.Subreports("rptLoanDetails").Database.Tables(0).SetDataSource(dt)
                     CType(ReportDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtDate"), TextObject).Text = Today.ToString("dd/MM/yyyy") & " " & TimeOfDay
                     CType(ReportDoc.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("txtUser"), TextObject).Text = userid & "/" & terminalid
                     ' Bank, branch and city names are joined with single spaces in that order.
