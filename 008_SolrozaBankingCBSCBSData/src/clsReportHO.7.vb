@@ -186,8 +186,8 @@ Partial Public Class ClsReportHO
     End Function
 
     ''' <summary>
-    ''' blndata reports whether dt had rows. dt is bound to template 10044, and its 13 column
-    ''' headings come from ColHead.
+    ''' blndata is True only when dt has rows and template 10044 loads. dt is bound to template
+    ''' 10044, and its 13 column headings come from ColHead.
     ''' </summary>
     Public Function GetALMBillTypeWiseRep(ByRef blndata As Boolean, ByVal ColHead() As String, ByVal workingdate As Date, ByVal terminalid As Integer, ByVal userid As String, ByVal dt As DataTable) As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim objRpt As New clsCallReport
@@ -242,8 +242,11 @@ Partial Public Class ClsReportHO
                 End With
 
 
+                blndata = True
+            Else
+                blndata = False
+                Exit Function
             End If
-            blndata = True
             Return objRpt.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetALMBillTypeWiseRep", g_modName, True)
