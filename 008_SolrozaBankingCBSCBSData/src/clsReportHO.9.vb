@@ -71,7 +71,7 @@ Partial Public Class ClsReportHO
                         For intRecCnt = 0 To Recs.Length - 1
                             strRecDtl = Recs(intRecCnt)("Name") & GetSpace(51 - FindLen(Recs(intRecCnt)("Name") & "")) & Recs(intRecCnt)("AlphaCode") & GetSpace(21 - FindLen(Recs(intRecCnt)("AlphaCode") & "")) & Recs(intRecCnt)("Designation") & GetSpace(51 - FindLen(Recs(intRecCnt)("Designation") & "")) & IIf(Val(Recs(intRecCnt)("MultipleLogin") & "") = 1, "Y", "N")
                             StringToRs(rTable, strRecDtl)
-                            strRecDtl = Recs(intRecCnt)("IdentityNumber") & "" & GetSpace(21 - FindLen(Recs(intRecCnt)("IdentityNumber") & "")) & GetNumStr(Recs(intRecCnt)("LogOutTime") & "", 0, 10) & GetSpace(2) & GetDate(Recs(intRecCnt)("CreationDate") & "") & GetSpace(2) & GetDate(Recs(intRecCnt)("DueDate") & "") & GetSpace(2) & IIf(Val(Recs(intRecCnt)("Disabled") & "") = 1, "Y", "N") & GetSpace(6) & Recs(intRecCnt)("LevelDesc") & ""
+                            strRecDtl = Recs(intRecCnt)("IdentityNumber") & "" & GetSpace(21 - FindLen(Recs(intRecCnt)("IdentityNumber") & "")) & GetNumStr(Recs(intRecCnt)("LogOutTime") & "", 0, 10) & GetSpace(2) & GetDate(Recs(intRecCnt)("CreationDate") & "") & GetSpace(2) & GetDate(Recs(intRecCnt)("DueDate") & "") & GetSpace(2) & IIf(Val(Recs(intRecCnt)("Disabled") & "") = 1, "N", "Y") & GetSpace(6) & Recs(intRecCnt)("LevelDesc") & ""
                             StringToRs(rTable, strRecDtl)
                             StringToRs(rTable, "")
                         Next intRecCnt
@@ -225,6 +225,9 @@ NextRec:
             If DBType = Enums.EnumClass.DataBaseTypeEnum.Oracle Then
                 If mSelection <> "" Then
                     strQuery = " AND " + mFldName + " IN (" + mSelection + ")"
+                End If
+                If fromDate > Date.MinValue AndAlso todate > Date.MinValue Then
+                    strQuery = strQuery + " and a.holidaydate between '" + GetDateStringForSQL(fromDate, False) + "' and '" + GetDateStringForSQL(todate, False) + "'"
                 End If
             ElseIf (DBType = Enums.EnumClass.DataBaseTypeEnum.SQLSERVER) Then
                 If mSelection <> "" Then
