@@ -117,7 +117,7 @@ Partial Public Class clsSociety
             If mOdSel = 3 Then
                 'Ther are being pulled directly from LoanDetails Table instead of FromOverDue History for present date
 
-                strQuery = strQuery & " -(c.dueprinciple+c.dueinterest+c.dueCharges)-(c.Recprinciple+c.Recinterest+c.RecCharges) as OD, "
+                strQuery = strQuery & " -((c.dueprinciple+c.dueinterest+c.dueCharges)-(c.Recprinciple+c.Recinterest+c.RecCharges)) as OD, "
 
             ElseIf mOdSel = 1 Then
 
@@ -312,7 +312,7 @@ Partial Public Class clsSociety
                 strSQL = "Select *, ademand + cdemand as tdemand, " & _
                 "arecovery = (case when trecovery <> 0 and ademand <> 0 and  " & _
                 "ademand > trecovery then trecovery when trecovery <> 0 and ademand <> 0 then ademand else 0 end), " & _
-                " crecovery = (case when trecovery <> 0 and ademand + cdemand <> 0 and ademand + cdemand > trecovery " & _
+                " crecovery = (case when trecovery <> 0 and ademand + cdemand <> 0 and ademand + cdemand > trecovery and trecovery > ademand " & _
                 " then trecovery - ademand else 0 end) from ( Select ac.acno, ac.name, at.accountname, at.alphacode, " & _
                 " poverdue = (" & GetIsNullForSQL() & "(b.dueprinciple,0) - " & GetIsNullForSQL() & "(b.recprinciple,0)) , " & _
                 "ademand = (case when (" & GetIsNullForSQL() & "(b.dueprinciple,0)  - " & GetIsNullForSQL() & "(b.recprinciple,0)) > 0 then (" & GetIsNullForSQL() & "(b.dueprinciple,0) - " & GetIsNullForSQL() & "(b.recprinciple,0)) else  0 end ) , " & _
@@ -331,7 +331,7 @@ Partial Public Class clsSociety
                 strSQL = " Select Z.*, ademand + cdemand as tdemand,  "
                 strSQL = strSQL & "(case when trecovery <> 0 and ademand <> 0 and  "
                 strSQL = strSQL & " ademand > trecovery then trecovery when trecovery <> 0 and ademand <> 0 then ademand else 0 end) AS arecovery,  "
-                strSQL = strSQL & " (case when trecovery <> 0 and ademand + cdemand <> 0 and ademand + cdemand > trecovery  "
+                strSQL = strSQL & " (case when trecovery <> 0 and ademand + cdemand <> 0 and ademand + cdemand > trecovery and trecovery > ademand  "
                 strSQL = strSQL & " then trecovery - ademand else 0 end) AS crecovery  "
                 strSQL = strSQL & " from ( Select ac.acno, ac.name, at.accountname, at.alphacode,  "
                 strSQL = strSQL & " ( nvl (b.dueprinciple,0) -  nvl (b.recprinciple,0))  AS poverdue,  "
