@@ -130,7 +130,7 @@ Partial Public Class clsSociety
 
             If mSecurityReport = 2 Then   'VEHICLE AGAINST SECURITY REGISTER
                 ' '' as OPR gives an empty OPR column on every row. mOrder 1 sorts by
-                ' Registrationdate.
+                ' RegDate.
                 strSql = "select SerialNumber as srno,a.acno as Acno,b.alphacode,c.Name as Pname," & _
                          "a.InvoiceAmount as VAmount, a.VehicleNumber as VNumber, " & _
                          " a.VehicleType as type,a.Make,a.mfgyear,'' as OPR,a.chasisNumber, " & _
@@ -147,7 +147,7 @@ Partial Public Class clsSociety
                               mFromNo & " and " & mToNo & _
                               " and l.Sanctiondate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & _
                               GetDateStringForSQL(mToDate, False) & "' " & _
-                              IIf(mOrder = 1, "Order by a.Registrationdate", "Order by a.Acno")
+                              IIf(mOrder = 1, "Order by a.RegDate", "Order by a.Acno")
                 RecordSet = OpenDataTable(strSql, "", True)
 
                 ' From here on, each insurance select renames its columns to srno, limitno,
@@ -189,7 +189,7 @@ Partial Public Class clsSociety
 
                 ' The header objects are set by name, so every layout must contain txtRepTitle,
                 ' txtBrName, txtUser and txtSelection as text objects, or the cast fails.
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Vehicle Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -231,7 +231,7 @@ Partial Public Class clsSociety
 
                 clsReport.m_Report.Database.Tables(0).SetDataSource(RecordSet)
 
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Gold Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -291,7 +291,7 @@ Partial Public Class clsSociety
                 clsReport.m_Report.Subreports("rptInsuranceSecurity").Database.Tables(0).SetDataSource(S21datatable)
 
 
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Govt. Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -352,7 +352,7 @@ Partial Public Class clsSociety
                 clsReport.m_Report.Subreports("rptInsuranceSecurity").Database.Tables(0).SetDataSource(S21datatable)
 
 
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Coop. Bonds Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -411,7 +411,7 @@ Partial Public Class clsSociety
                 clsReport.m_Report.Subreports("rptInsuranceSecurity").Database.Tables(0).SetDataSource(S21datatable)
 
 
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "KVP Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -471,7 +471,7 @@ Partial Public Class clsSociety
                 clsReport.m_Report.Subreports("rptInsuranceSecurity").Database.Tables(0).SetDataSource(S21datatable)
 
 
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Share Against Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Premises Security Register" & " Date From : " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -563,7 +563,7 @@ Partial Public Class clsSociety
                 End If
 
                 clsReport.m_Report.Database.Tables(0).SetDataSource(RecordSet)
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Farm Mach. Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Fisheries Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -592,7 +592,7 @@ Partial Public Class clsSociety
                 End If
 
                 clsReport.m_Report.Database.Tables(0).SetDataSource(RecordSet)
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Farm Mach. Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Land Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -620,7 +620,7 @@ Partial Public Class clsSociety
                 End If
 
                 clsReport.m_Report.Database.Tables(0).SetDataSource(RecordSet)
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Farm Mach. Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Live Stock Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
@@ -650,7 +650,7 @@ Partial Public Class clsSociety
 
 
                 clsReport.m_Report.Database.Tables(0).SetDataSource(RecordSet)
-                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Farm Mach. Security Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
+                CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Agr.-Live Stock Insurance Register As On Date : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(clsReport.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Account No From " & mFromNo & " To " & mToNo
