@@ -90,10 +90,9 @@ Partial Public Class clsSociety
                                   " order by m2.trndate desc) " & _
                                   " where rownum = 1), " & _
                                   "  NVL ((SELECT openingbalance FROM dailytransactions d WHERE  " & _
-                                  " d.acno=am.acno and d.type<27),clearbalance+pendingclg+AccumulatedInt)) as openingbalance   " & _
+                                  " d.acno=am.acno and d.type<27 and rownum = 1),clearbalance+pendingclg+AccumulatedInt)) as openingbalance   " & _
                                   " from Accounts c ,accountmaster am where am.Acno=c.Acno " & _
                                   " and  c.openingdate <= '" & GetDateStringForSQL(mtrndate, False) & "' " & _
-                                  " and rownum = 1 " & _
                                   " )tmp  " & _
                                   " ,AccountType T,AccountMaster c,accounts ac  " & _
                                   " Where(t.code = ac.AcType And c.acno = tmp.acno And c.acno = ac.acno) " & _
@@ -273,7 +272,7 @@ Partial Public Class clsSociety
                                              "From AccountType T,AccountMaster c ,Accounts ac " & _
                                              " Where(t.code = ac.AcType And c.Acno = ac.acno)" & _
                                              " and T.Code in ( " & mactype & ")" & _
-                                             "   Union(All) " & _
+                                             "   Union All " & _
                                              " Select T.Code, T.AccountName as Account,IntRateDr=abs(c.InterestRate), " & _
                                              " RBal=" & GetIsNullForSQL() & "((c.DepositAmount-c.Partwithdrawal),0), " & _
                                              "  Product = (c.InterestRate * (c.DepositAmount - c.Partwithdrawal))  " & _
@@ -421,7 +420,6 @@ Partial Public Class clsSociety
                     tRow.Item("NoOFAcOPenTd") = GetValues(repType.TodayNoOfAcOpen, intbasetype, dtDuplicate.Rows(i).Item("code"), mdate)
                     tRow.Item("DrBalToday") = GetValues(repType.TodayDrBal, intbasetype, dtDuplicate.Rows(i).Item("code"), mdate)
                     tRow.Item("NoOFAcCloseTD") = GetValues(repType.TodayNoOFAcClose, intbasetype, dtDuplicate.Rows(i).Item("code"), mdate)
-                    tRow.Item("NoOFAcCloseTD") = 0
                     dtTable1.Rows.Add(tRow)
                 Next i
             End If
@@ -437,7 +435,7 @@ Partial Public Class clsSociety
                 objRpt.m_Report.Database.Tables(0).SetDataSource(dtTable1)
                 ' The Date is concatenated through implicit string conversion, so its format
                 ' follows the current culture.
-                CType(objRpt.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = stHead & " " & mWorkingDate
+                CType(objRpt.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = stHead & " " & mdate
                 CType(objRpt.m_Report.ReportDefinition.ReportObjects.Item("txtBankName"), TextObject).Text = gStrRepHeader
             End If
 
