@@ -84,10 +84,10 @@ Partial Public Class clsSociety
                                     " Union All " & _
                                     " Select count(*) b  from DepositMaster where scheme=" & AcCode & " and depositdate<'" & GetDateStringForSQL(workingdate, False) & "' And (ClosingDate IS NULL Or ClosingDate >= '" & GetDateStringForSQL(workingdate, False) & "') and status=9)) a "
                     Else
-                        ' This returns two rows, and only the first row's value is read below.
-                        mSqlStr = " select count(*)  from accounts where actype=" & AcCode & " and openingdate<'" & GetDateStringForSQL(workingdate, False) & "' and status<>9 And ClosingDate Is NULL " & _
+                        ' The two counts are summed into a single row.
+                        mSqlStr = "Select sum(b) from  ((select count(*) b  from accounts where actype=" & AcCode & " and openingdate<'" & GetDateStringForSQL(workingdate, False) & "' and status<>9 And ClosingDate Is NULL " & _
                               " and basetype in (4,5)  Union All " & _
-                              " select count(*)  from accounts where actype=" & AcCode & " and openingdate<'" & GetDateStringForSQL(workingdate, False) & "'and status=9  And ClosingDate >= '" & GetDateStringForSQL(workingdate, False) & "'  and basetype in (4,5)"
+                              " select count(*) b  from accounts where actype=" & AcCode & " and openingdate<'" & GetDateStringForSQL(workingdate, False) & "'and status=9  And ClosingDate >= '" & GetDateStringForSQL(workingdate, False) & "'  and basetype in (4,5))) a "
                     End If
 
                 Case repType.TodayCrBal
@@ -111,7 +111,7 @@ Partial Public Class clsSociety
                            " Union All " & _
                            " select count(*) b  from DepositMaster where scheme=" & AcCode & " and depositdate='" & GetDateStringForSQL(workingdate, False) & "' And (ClosingDate > '" & GetDateStringForSQL(workingdate, False) & "' Or ( ClosingDate Is NULL And Status <> 9)))) a"
                     Else
-                        mSqlStr = "select count(*)  from accountmaster where actype=" & AcCode & " and openingdate='" & GetDateStringForSQL(workingdate, False) & "' and status<>9 and basetype in (4,5)"
+                        mSqlStr = "select count(*)  from accounts where actype=" & AcCode & " and openingdate='" & GetDateStringForSQL(workingdate, False) & "' and status<>9 and basetype in (4,5)"
                     End If
                 Case repType.TodayDrBal
                     If intSelect = 1 Then
@@ -132,18 +132,18 @@ Partial Public Class clsSociety
                                     " Union All " & _
                                     " select count(*) b  from DepositMaster where scheme=" & AcCode & " and ClosingDate='" & GetDateStringForSQL(workingdate, False) & "' and status=9)) a  "
                     Else
-                        mSqlStr = "select count(*)  from accountmaster where ClosingDate='" & GetDateStringForSQL(workingdate, False) & "' and status=9 and basetype in (4,5)"
+                        mSqlStr = "select count(*)  from accounts where actype=" & AcCode & " and ClosingDate='" & GetDateStringForSQL(workingdate, False) & "' and status=9 and basetype in (4,5)"
                     End If
                 Case repType.ClosingBalance
                     If intSelect = 1 Then
-                        ' Sums closingBal over every balances row for the type dated on or before
-                        ' workingdate.
+                        ' Sums, per account, the closingBal of its latest balances row dated on or
+                        ' before workingdate.
                         mSqlStr = "select sum(a.closingBal) from balances a,accounttype b where " & _
-                                                  "b.code=" & AcCode & " and a.actype=b.code and Trndate<='" & GetDateStringForSQL(workingdate, False) & "' and b.basetype in (2,3,6) "
+                                                  "b.code=" & AcCode & " and a.actype=b.code and a.Trndate=(select max(c.Trndate) from balances c where c.acno=a.acno and c.Trndate<='" & GetDateStringForSQL(workingdate, False) & "') and b.basetype in (2,3,6) "
 
                     Else
                         mSqlStr = "select sum(a.closingBal) from balances a,accounttype b where " & _
-                                                  "b.code=" & AcCode & " and a.actype=b.code and Trndate<='" & GetDateStringForSQL(workingdate, False) & "' and b.basetype in (4,5) "
+                                                  "b.code=" & AcCode & " and a.actype=b.code and a.Trndate=(select max(c.Trndate) from balances c where c.acno=a.acno and c.Trndate<='" & GetDateStringForSQL(workingdate, False) & "') and b.basetype in (4,5) "
 
                     End If
 
