@@ -96,11 +96,11 @@ Partial Public Class clsSociety
                 "' group by  acno,depositnumber) as OtherAmount,"
             mStr = mStr & " (select sum(Amount) from monthlytransactions where actype in(" & mactype & ") and crdr>3 and type in(21,26)" & _
                 " and acno=a.acno and depositnumber=a.depositnumber and status=0 and type<27  and trndate between '" & _
-                GetDateStringForSQL(mworkingdate.AddDays(-1), False) & "' and '" & DateAdd(DateInterval.Day, -1, mworkingdate) & _
+                GetDateStringForSQL(mworkingdate.AddDays(-1), False) & "' and '" & GetDateStringForSQL(mworkingdate.AddDays(-1), False) & _
                 "' and (particulars ='Int Rev to PL' or particulars ='Excess Int Provi Reverse')" & _
                 " group by  acno,depositnumber) as InterestLess"
             mStr = mStr & " from dailytransactions  a"
-            mStr = mStr & " where accounttype in(" & mactype & ")"
+            mStr = mStr & " where actype in(" & mactype & ")"
             mStr = mStr & " and a.status=0 and a.type<27"
             mStr = mStr & " and trndate between '" & _
                 GetDateStringForSQL(mworkingdate.AddDays(-1), False) & "' and '" & GetDateStringForSQL(mworkingdate.AddDays(-1), False) & "'"
@@ -116,49 +116,22 @@ Partial Public Class clsSociety
             Pkey(1) = dtMasterNpa.Columns("acno")
             dtMasterNpa.PrimaryKey = Pkey
 
-            If dtmain.Rows.Count > 0 Then
-                For i As Integer = 0 To dtmain.Rows.Count - 1
-                    rwNpa = dtMasterNpa.Rows.Find(New Object() {dtmain.Rows(i)("depositnumber"), dtmain.Rows(i)("acno")})
-                    If rwNpa Is Nothing Then
-                        PartWithdrwal = 0 : dblCurrentIntPaid = 0
-                        dblInterestPartwithdrawal = 0 : dblOtherAmount = 0
-                        dblCurrInterest = 0
-                    Else
-                        PartWithdrwal = rwNpa("Partwithdrawal")
-                        dblCurrentIntPaid = rwNpa("InterestPaid")
-                        dblInterestPartwithdrawal = rwNpa("InterestAmount")
-                        dblOtherAmount = rwNpa("OtherAmount")
-                        dblCurrInterest = rwNpa("InterestLess")
-                    End If
-                Next
-            End If
-
             Dim Pkey1(1) As DataColumn
             Pkey1(0) = dtDetDema.Columns("depositnumber")
             Pkey1(1) = dtDetDema.Columns("acno")
             dtDetDema.PrimaryKey = Pkey1
 
             If dtmain.Rows.Count > 0 Then
-                For K As Integer = 0 To dtmain.Rows.Count - 1
-                    rwDetDema = dtDetDema.Rows.Find(New Object() {dtmain.Rows(K)("depositnumber"), dtmain.Rows(K)("acno")})
-                    If rwDetDema Is Nothing Then
-                        PartWithdrwal = 0 : dblCurrentIntPaid = 0
-                        dblInterestPartwithdrawal = 0 : dblOtherAmount = 0
-                        dblCurrInterest = 0
-                    Else
-                        ' Daily amounts are added onto the totals read from the monthly pass for
-                        ' the same deposit.
-                        PartWithdrwal = PartWithdrwal + rwDetDema("Partwithdrawal")
-                        dblCurrentIntPaid = dblCurrentIntPaid + rwDetDema("InterestPaid")
-                        dblInterestPartwithdrawal = dblInterestPartwithdrawal + rwDetDema("InterestAmount")
-                        dblOtherAmount = dblOtherAmount + rwDetDema("OtherAmount")
-                        dblCurrInterest = dblCurrInterest + rwDetDema("InterestLess")
-                    End If
-                Next
-            End If
-
-            If dtmain.Rows.Count > 0 Then
                 For j As Integer = 0 To dtmain.Rows.Count - 1
+                    rwNpa = dtMasterNpa.Rows.Find(New Object() {dtmain.Rows(j)("depositnumber"), dtmain.Rows(j)("acno")})
+                    rwDetDema = dtDetDema.Rows.Find(New Object() {dtmain.Rows(j)("depositnumber"), dtmain.Rows(j)("acno")})
+                    ' Daily amounts are added onto the totals read from the monthly pass for
+                    ' the same deposit.
+                    PartWithdrwal = DepositSum(rwNpa, "Partwithdrawal") + DepositSum(rwDetDema, "Partwithdrawal")
+                    dblCurrentIntPaid = DepositSum(rwNpa, "InterestPaid") + DepositSum(rwDetDema, "InterestPaid")
+                    dblInterestPartwithdrawal = DepositSum(rwNpa, "InterestAmount") + DepositSum(rwDetDema, "InterestAmount")
+                    dblOtherAmount = DepositSum(rwNpa, "OtherAmount") + DepositSum(rwDetDema, "OtherAmount")
+                    dblCurrInterest = DepositSum(rwNpa, "InterestLess") + DepositSum(rwDetDema, "InterestLess")
                     ' A null NetBalance counts as 0. Example: 1000 + 200 part withdrawal - 50
                     ' interest credited + 30 interest paid - 100 other credits = 1080.
                     dtmain.Rows(j)("NetBalance") = IIf(IsDBNull(dtmain.Rows(j)("NetBalance")), 0, dtmain.Rows(j)("NetBalance")) + PartWithdrwal - dblInterestPartwithdrawal + dblCurrentIntPaid - dblOtherAmount
@@ -248,7 +221,7 @@ Partial Public Class clsSociety
                      " where acno=a.acno),0) as Weight, " & GetIsNullForSQL() & "((select sum(Netweight) from goldsecurity where acno=a.acno),0) as NetWeight, " & GetIsNullForSQL() & _
                      "((select sum(TotalValue) from goldsecurity where acno=a.acno),0) as TotalValue,  " & GetIsNullForSQL() & "((select sum(amount)" & _
                      " from LimitAccount where acno=c.acno and status<>9),0) as Amount,  c.Name , d.alphacode, d.code " & _
-                     " from monthlytransactions a,accounts c,AccountMaster AM,accounttype d  where  a.acno=c.acno and c.actype=d.code" & _
+                     " from " & mModule & " a,accounts c,AccountMaster AM,accounttype d  where  a.acno=c.acno and c.actype=d.code" & _
                      " and c.status<>9 and a.status=0 and a.authorised=1  and a.Acno=am.Acno  and a.trndate between'" & GetDateStringForSQL(mFromDate, False) & "'" & _
                      " and '" & GetDateStringForSQL(mToDate, False) & "'  and a.acno between  " & mFromAcno & " and " & mToAcNo & "   order by d.code,a.acno"
             dtMain = OpenDataTable(mStr, "", True)
@@ -386,13 +359,20 @@ Partial Public Class clsSociety
                 CType(objRepData.m_Report.ReportDefinition.ReportObjects("txtBrName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                 CType(objRepData.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
                 CType(objRepData.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
+                blnData = True
+                Return objRepData.m_Report
+            Else
+                blnData = False
             End If
-            blnData = True
-            Return objRepData.m_Report
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBStatInRespectofAdvRecoveries", g_modName, True)
         End Try
 
+    End Function
+
+    Private Shared Function DepositSum(ByVal rw As DataRow, ByVal col As String) As Double
+        If rw Is Nothing OrElse IsDBNull(rw(col)) Then Return 0
+        Return CDbl(rw(col))
     End Function
 
     ''' <summary>
