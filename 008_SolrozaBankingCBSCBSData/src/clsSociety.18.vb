@@ -92,9 +92,9 @@ Partial Public Class clsSociety
 
             Next
 
-            If mdetail = True Then
-                If crpt.GetReport(11117, EnumClass.RptFileTypeEnum.Rpt, True) Then
-                    crpt.m_Report.Database.Tables(0).SetDataSource(dTable)
+            If crpt.GetReport(11117, EnumClass.RptFileTypeEnum.Rpt, True) Then
+                crpt.m_Report.Database.Tables(0).SetDataSource(dTable)
+                If mdetail = True Then
                     crpt.m_Report.ReportDefinition.Sections("Section3").SectionFormat.EnableSuppress = False
                     crpt.m_Report.ReportDefinition.Sections("Section7").SectionFormat.EnableSuppress = False
                 Else
@@ -102,6 +102,8 @@ Partial Public Class clsSociety
                     crpt.m_Report.ReportDefinition.Sections("Section7").SectionFormat.EnableSuppress = True
                 End If
                 CType(crpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Demand Collection And Recovery " & IIf(mdetail = True, "Detail", "Summary") & " statment with Non-Overdue From Date " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy") & ""
+            Else
+                blnData = False : Return Nothing
             End If
 
             blnData = True
@@ -118,7 +120,7 @@ Partial Public Class clsSociety
         Dim dTable As New DataTable
         Try
 
-            mSQL = " select a. acno,c.name as PName,b.code as AcCode,b.alphacode,b.accountname,    a.maturitydate,case when interestindicator=1 then   (a.depositamount+a.interestamount) else a.depositamount end AS maturityAmount,  '" & mForDate.ToString(SQLDATEFORMAT(False)) & "' as WrDate from depositmaster a,accounttype b ,Accounts c  Where a.acno  = b.code  " & vbTab & "and a.acno=c.acno  and " & GetIsNullForSQL() & "(c.status,0)<>9" & _
+            mSQL = " select a. acno,c.name as PName,b.code as AcCode,b.alphacode,b.accountname,    a.maturitydate,case when interestindicator=1 then   (a.depositamount+a.interestamount) else a.depositamount end AS maturityAmount,  '" & mForDate.ToString(SQLDATEFORMAT(False)) & "' as WrDate from depositmaster a,accounttype b ,Accounts c  Where c.actype  = b.code  " & vbTab & "and a.acno=c.acno  and " & GetIsNullForSQL() & "(c.status,0)<>9" & _
     "  and b.alphacode in (" & mAcType & ") order by a.acno"
 
             dTable = OpenDataTable(mSQL, "", True)
@@ -163,12 +165,12 @@ Partial Public Class clsSociety
         Try
             mSQL = " select a.acno,ac.name,b.code as Accode,b.alphacode,b.AccountName,ac.openingdate, " & _
                 "    a.depositamount,a.interestrate,a.maturitydate,a.lienreference, " & _
-                "   (select alphacode from accounttype where code=ac.actype) AS LoanAcType , " & _
+                "   (select alphacode from accounttype where code=(select actype from accounts where acno=l.acno)) AS LoanAcType , " & _
                 "   l.principle,lm.sanctiondate,c.clearbalance as LoanBalance,0 as LoanIntrate" & _
         "   from depositmaster a,accounttype b,accountmaster c,loandetails l,limitaccount lm,Lien LMR , Accounts ac " & _
-        " Where Ac.Actype = b.code  and  a.acno = ac.acno and l.acno=ac.acno and   a.Acno = lmr.Acno And " & _
+        " Where Ac.Actype = b.code  and  a.acno = ac.acno and   a.Acno = lmr.Acno And " & _
         "lmr.lienforaccount = l.Acno and a.Depositnumber=lmr.Depositnumber   and c.acno=lmr.lienforaccount and l.acno=lm.acno " & _
-        " and lm.acno =ac.acno and a.Status <> 9 And ac.Status <> 9 and lm.Status <> 9  and b.code in (" & mAcType & ")  order by a.acno "
+        " and a.Status <> 9 And ac.Status <> 9 and lm.Status <> 9  and b.code in (" & mAcType & ")  order by a.acno "
 
             dTable = OpenDataTable(mSQL, "", True)
             If dTable.Rows.Count <= 0 Then blnData = False : Return Nothing
@@ -178,7 +180,7 @@ Partial Public Class clsSociety
                 If msummary = True Then
                     CType(crpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Loan Against Term Deposits  (Summary) as on : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 Else
-                    CType(crpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Loan Against Term Deposits  (Summary) as on : - " & mWorkingDate.ToString("dd/MM/yyyy")
+                    CType(crpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = "Loan Against Term Deposits as on : - " & mWorkingDate.ToString("dd/MM/yyyy")
                 End If
                 CType(crpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID  : " & mUserId & " / " & mTerminalId
                 CType(crpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
