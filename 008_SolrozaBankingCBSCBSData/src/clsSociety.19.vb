@@ -44,14 +44,14 @@ Partial Public Class clsSociety
                 mSQL = mSQL & " sum(NoOfAc2) as NoOfAc2, sum(NoOfAc3) as NoOfAc3, sum(NoOfAc4) as NoOfAc4  "
                 mSQL = mSQL & " from  "
                 mSQL = mSQL & " ( select P.Code,p.descr as Purpose,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 3 then Principle else 0 end as  Amount1, "
-                mSQL = mSQL & "  case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 3 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 5 then Principle else 0 end as  Amount2, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 5 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 7 then Principle else 0 end as  Amount3, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 7 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 9 then Principle else 0 end as  Amount4, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 3 then 1 else 0 end as  NoOFAc1,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 3 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 5 then 1 else 0 end as  NoOfAc2,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 5 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 7 then 1 else 0 end as  NoOfAc3,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) > 7 and CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)- CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT) <= 9 then 1 else 0 end as  NoOfAc4 "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 3 then Principle else 0 end as  Amount1, "
+                mSQL = mSQL & "  case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 3 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 5 then Principle else 0 end as  Amount2, "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 5 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 7 then Principle else 0 end as  Amount3, "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 7 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 9 then Principle else 0 end as  Amount4, "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 3 then 1 else 0 end as  NoOFAc1,  "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 3 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 5 then 1 else 0 end as  NoOfAc2,  "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 5 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 7 then 1 else 0 end as  NoOfAc3,  "
+                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 7 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 9 then 1 else 0 end as  NoOfAc4 "
                 mSQL = mSQL & " from loandetails l,accounts a,purpose p , Accountcodes ac  "
                 mSQL = mSQL & " Where a.AcNo = l.AcNo  "
                 mSQL = mSQL & " And  P.code in (" & mpurpose & ")  "
@@ -165,20 +165,21 @@ Partial Public Class clsSociety
                                 "And status = 0 " & _
                                 "And Type < 26 " & _
                                 "And crdr > 3 " & _
-                                " and trndate between '" & GetDateStringForSQL(myEnDate) & "'and '" & GetDateStringForSQL(myEnDate) & "' and acno=" & myacno & ""
+                                " and trndate between '" & GetDateStringForSQL(mystdate) & "'and '" & GetDateStringForSQL(myEnDate) & "' and acno=" & myacno & ""
             Else
                 strSql = "select " & GetIsNullForSQL() & "(sum(amount),0) as Advance from monthlytransactions where " & _
                                " Authorised = 1 " & _
                                "And status = 0 " & _
                                "And Type < 26 " & _
                                "And crdr < 4 " & _
-                                " and trndate between '" & GetDateStringForSQL(myEnDate) & "'and '" & GetDateStringForSQL(myEnDate) & "' and acno=" & myacno & ""
+                                " and trndate between '" & GetDateStringForSQL(mystdate) & "'and '" & GetDateStringForSQL(myEnDate) & "' and acno=" & myacno & ""
             End If
 
 
             myTable = OpenDataTable(strSql)
             GetAdvanceReconvery = myTable
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetAdvanceReconvery", g_modName)
         End Try
     End Function
     Public Function GetAmount(ByVal myacno As Long, ByVal mystdate As Date, ByVal myEnDate As Date, ByVal mcomp As String) As DataTable
@@ -195,6 +196,7 @@ Partial Public Class clsSociety
             GetAmount = myTable
 
         Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetAmount", g_modName)
         End Try
     End Function
     '-------------------------------------------------------------------------------------------------------------------------
@@ -278,6 +280,7 @@ Partial Public Class clsSociety
                     blnData = True
                 End If
             Catch ex As Exception
+                Throw
             End Try
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposewiseLoanReport", g_modName)
