@@ -212,9 +212,9 @@ Partial Public Class clsSociety
             If DBType = DataBaseTypeEnum.Oracle Then
                 ' The rows are sorted again on read because the ORDER BY used when filling the
                 ' table does not fix the order in which rows are stored.
-                rsMember = OpenDataTable("Select * from " & mTmpPartyTable & " order by transactiondate, vouchernumber ", "", True)
+                rsMember = OpenDataTable("Select * from " & mTmpPartyTable & " order by to_date(transactiondate,'DD MMM YYYY'), vouchernumber ", "", True)
             Else
-                rsMember = OpenDataTable("Select * from " & mTmpPartyTable & " order by transactiondate, vouchernumber ", mTmpPartyTable, False)
+                rsMember = OpenDataTable("Select * from " & mTmpPartyTable & " order by convert(datetime, transactiondate, 113), vouchernumber ", mTmpPartyTable, False)
             End If
 
             ' Placeholder rows are built only when the whole society has no transactions in
@@ -337,10 +337,12 @@ Partial Public Class clsSociety
                     rptHO.m_Report.Database.Tables(0).SetDataSource(rsMember)
 
                 Catch ex As Exception
+                    Throw
                 End Try
             Else
                 ' If the report definition cannot be loaded, the function returns Nothing and
-                ' leaves blnData as the caller passed it.
+                ' sets blnData to False.
+                blnData = False
                 mRetVal = Nothing
                 Exit Function
             End If
