@@ -180,8 +180,8 @@ Partial Public Class clsSociety
         Dim mTableName As String = ""
 
 
-        ' This is the balance at mFromDate. It feeds the OpBal and OpBalHo formulas further down.
-        mClosingBal = CType(objBalances.GetClosingBalForTheGivenDate(mFromAcNo, mFromDate, mBranchId), System.Double)
+        ' This is the balance at the end of the day before mFromDate. It feeds the OpBal and OpBalHo formulas further down.
+        mClosingBal = CType(objBalances.GetClosingBalForTheGivenDate(mFromAcNo, mFromDate.AddDays(-1), mBranchId), System.Double)
 
         ' DailyTransactions is read only when both ends of the period fall on the working date.
         ' Any other period reads MonthlyTransactions.
