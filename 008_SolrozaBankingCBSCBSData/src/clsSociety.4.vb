@@ -94,7 +94,7 @@ Partial Public Class clsSociety
                 ' Only authorised rows with a null or zero status and a type below 26 are counted,
                 ' in both options.
                 strSql = strSql & "  and b.Code in (" & BuildCodeListForSQL(mAcType) & ")  and MT.trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' " & _
-                                  " and c.Actype=t.code and " & GetIsNullForSQL() & "(MT.status,0)=0 and MT.authorised=1 and MT.type<26"
+                                  " and c.Actype=t.code and b.Code=c.Actype and " & GetIsNullForSQL() & "(MT.status,0)=0 and MT.authorised=1 and MT.type<26"
             ElseIf mOptionWise = 2 Then
                 ' Option 2 adds customernumber after the select list, before FROM. It matches the
                 ' codes against customer.code, limited to basetype 2.
@@ -106,7 +106,7 @@ Partial Public Class clsSociety
                     strSql = strSql & " and c.acno = ld.acno(+) "
                 End If
                 strSql = strSql & "  and d.code in (" & BuildCodeListForSQL(mAcType) & ")  and d.basetype = 2  and MT.trndate between '" & GetDateStringForSQL(mFromDate, False) & "' and '" & GetDateStringForSQL(mToDate, False) & "' " & _
-                                  " and c.Actype=t.code and " & GetIsNullForSQL() & "(MT.status,0)=0 and MT.authorised=1 and MT.type<26"
+                                  " and c.Actype=t.code and b.Code=c.Actype and " & GetIsNullForSQL() & "(MT.status,0)=0 and MT.authorised=1 and MT.type<26"
             End If
             ' OpenDataTable is called with the SQL text exactly as built above.
             mTable = OpenDataTable(strSql, "", True)
@@ -122,8 +122,8 @@ Partial Public Class clsSociety
                     blnReport = objRpt.GetReport(11010, RptFileTypeEnum.Report, True)
                 End If
                 If blnReport Then
-                    ' Failures while setting the data source or header text are swallowed, so the
-                    ' report is still returned with blnData True.
+                    ' Failures while setting the data source or header text are passed on to the
+                    ' caller.
                     Try
                         objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
@@ -131,6 +131,7 @@ Partial Public Class clsSociety
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Summary"
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
                     Catch ex As Exception
+                        Throw
                     End Try
                 Else : Return Nothing
                 End If
@@ -140,9 +141,10 @@ Partial Public Class clsSociety
                         objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Summary"
+                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Detail"
                         CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
                     Catch ex As Exception
+                        Throw
                     End Try
                 Else : Return Nothing
                 End If
@@ -378,9 +380,10 @@ Partial Public Class clsSociety
                 CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
                 CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = mUserId & " / " & mTerminalId
                 CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "AccountNo Between " & mFromAcno & " And " & mToAcNo
+            Else : Return Nothing
             End If
-            ' objRpt.m_Report is returned and blnData set True whenever rows exist, whatever
-            ' GetReport returned.
+            ' objRpt.m_Report is returned and blnData set True whenever rows exist and the
+            ' layout loaded.
             GetDCBGoldLoanDueDateRegister = objRpt.m_Report
             blnData = True
         End If
