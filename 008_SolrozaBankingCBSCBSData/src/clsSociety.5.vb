@@ -89,9 +89,11 @@ Partial Public Class clsSociety
                     End If
 
                 End If
+                If blnIsReport Then GetDCBPurposeWiseRegister = clsReport.m_Report
+                blnData = blnIsReport
+            Else
+                blnData = False
             End If
-            GetDCBPurposeWiseRegister = clsReport.m_Report
-            blnData = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposeWiseRegister", g_modName, True)
         End Try
