@@ -202,14 +202,12 @@ Partial Public Class clsReport5
                             ' latest Balances date on or before curDate. With bDate empty,
                             ' that cutoff is curDate.
                             tmpSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join " & _
-                                    "(Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
+                                    "(Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
 
-                            ' Requiring x.Branchcode to match removes accounts with no
-                            ' Balances row at the cutoff. A final group left with no accounts
-                            ' still appears through the outer join, and its amounts become 0
-                            ' through the null check.
+                            ' An account with no Balances row at the cutoff keeps its current
+                            ' balance; its prior-year amount becomes 0 through the null check.
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  " & _
-                             "and x.Branchcode =g.BranchCode ) d on d.finalgroupcode = c.finalgroupcode " & _
+                             "and g.BranchCode = " & HOBRANCHCODE & " ) d on d.finalgroupcode = c.finalgroupcode " & _
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
@@ -250,10 +248,10 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, g.closingbalance as ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join " & _
-                                    "(Select Acno, ClosingBalance,Branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
+                                    "(Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
 
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  " & _
-                             "and x.Branchcode =g.BranchCode ) d on d.finalgroupcode = c.finalgroupcode " & _
+                             "and g.BranchCode = " & pBrCode & " ) d on d.finalgroupcode = c.finalgroupcode " & _
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
@@ -353,10 +351,10 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join " & _
-                                    "(Select Acno, ClosingBalance,BranchCode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
+                                    "(Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
 
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  " & _
-                             "and x.Branchcode =g.BranchCode  ) d on d.finalgroupcode = c.finalgroupcode " & _
+                             "and g.BranchCode = " & HOBRANCHCODE & "  ) d on d.finalgroupcode = c.finalgroupcode " & _
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ")")
@@ -385,9 +383,9 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, g.closingbalance as ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join " & _
-                                    "(Select Acno, ClosingBalance,branchcode From Balances where TrnDate = (Select Max(TrnDate) From Balances where trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
+                                    "(Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
 
-                            tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and x.Branchcode =g.BranchCode) d on d.finalgroupcode = c.finalgroupcode " & _
+                            tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and g.BranchCode = " & pBrCode & ") d on d.finalgroupcode = c.finalgroupcode " & _
                      "and c.subgroupcode = d.subgroupcode ")
 
                             tmpSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = 1, "1,2,5", "3,4") & ") ")
@@ -478,13 +476,13 @@ Partial Public Class clsReport5
             ' Consolidation divides each column by the target currency's rate for the same
             ' date, which reverses the conversion above. For example, 12000 at a target
             ' NotRate of 120 gives 100. If the currency has no rate row on that date, the
-            ' amount becomes 0. A NotRate of 0 makes the division fail.
+            ' amount stays as it is. A NotRate of 0 makes the division fail.
             If pConsoleCurrency.Trim <> "" Then
-                strSql = " Update " & tmpCTable & " Set ClosingBalance = " & GetIsNullForSQL() & "(ClosingBalance / (Select " & _
-                        GetIsNullForSQL() & "(NotRate,1) From " & tmpPreCurrTable & " Where Code = '" & _
-                        Replace(pConsoleCurrency, "'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtPrYearDate) & "'),0), ClearBalance = " & GetIsNullForSQL() & "(ClearBalance / (Select " & _
-                        GetIsNullForSQL() & "(NotRate,1) " & _
-                        "From " & tmpCurrTable & " Where Code = '" & Replace(pConsoleCurrency, "'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate) & "'),0)"
+                strSql = " Update " & tmpCTable & " Set ClosingBalance = " & GetIsNullForSQL() & "(ClosingBalance / " & GetIsNullForSQL() & "((Select " & _
+                        "NotRate From " & tmpPreCurrTable & " Where Code = '" & _
+                        Replace(pConsoleCurrency, "'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(dtPrYearDate) & "'),1),0), ClearBalance = " & GetIsNullForSQL() & "(ClearBalance / " & GetIsNullForSQL() & "((Select " & _
+                        "NotRate " & _
+                        "From " & tmpCurrTable & " Where Code = '" & Replace(pConsoleCurrency, "'", "''") & "' and ApplcableRateDate='" & GetDateStringForSQL(pFDate) & "'),1),0)"
 
                 ExecuteQuery(strSql, False)
             End If
