@@ -25,7 +25,7 @@ Partial Public Class clsReport5
                                          Optional ByVal pPO_DD_All As Short = 0, Optional ByVal pBaseType As Short = 0, Optional ByRef pGetDataTableOnly As Boolean = False,
                                          Optional ByVal intOptDaily As Integer = 0) As String
         Dim sSql1 As New StringBuilder
-        Dim sSqlRemarks, sSqlAcType, sSqlDr1, sSqlcr, sSqlAcc, sSqlAc, sSqlCond, sSqlTmp, strTmpConsCrInt, strTmpConsCr As String
+        Dim sSqlRemarks, sSqlAcType, sSqlDr1, sSqlcr, sSqlAcc, sSqlAc, sSqlCond, sSqlTmp, sSqlInto, sSqlIntoFrom, strTmpConsCrInt, strTmpConsCr As String
         Dim sSqlSearch, sSqlPoDd As StringBuilder
         sSqlAc = String.Empty
         sSqlAcType = String.Empty
@@ -44,17 +44,21 @@ Partial Public Class clsReport5
         Try
 
             ' Single quotes are doubled because the currency code is pasted into SQL string
-            ' literals. Trimming and uppercasing happen only later, so the filters built before
-            ' that point use the value as passed.
-            mCurrencyCode = (mCurrencyCode & "").Replace("'", "''")
+            ' literals. The value is trimmed and uppercased here, so every filter built below
+            ' uses the same form.
+            mCurrencyCode = (mCurrencyCode & "").Trim.ToUpper.Replace("'", "''")
             If DBType = EnumClass.DataBaseTypeEnum.ORACLE Then
                 ' The name combines the 12-hour time hhmmss with a random number from 0 to 999,
                 ' for example "tmpAbTenLac" & "031502" & "417". The suffixes "1" and "2" are added
                 ' to this name for the search and PO/DD tables.
                 sSqlTmp = "tmpAbTenLac" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
+                sSqlInto = " create table "
+                sSqlIntoFrom = " as select * from "
             Else
                 ' The "#" prefix makes these SQL Server local temporary tables.
                 sSqlTmp = "#tmpAboveTenLac" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
+                sSqlInto = " select * into "
+                sSqlIntoFrom = " from "
             End If
 
             sSqlTmpQuery = ""
@@ -111,15 +115,15 @@ Partial Public Class clsReport5
                     sSqlSearch.Append(" and currencycode = '" & mCurrencyCode & "' ")
                 End If
 
-                ' bytCur counts the batches already written. The first batch uses SELECT INTO,
-                ' which creates tables 1 and 2, and later batches must append with INSERT.
+                ' bytCur counts the batches already written. The first batch creates tables 1
+                ' and 2 from its select, and later batches must append with INSERT.
                 ' Reordering these steps makes the first INSERT fail because the tables do not
                 ' exist yet.
                 If bytCur = 0 Then
-                    Call ExecuteQuery(" select * into " & sSqlTmp & "1 from " & vbTab & "( " _
+                    Call ExecuteQuery(sSqlInto & sSqlTmp & "1" & sSqlIntoFrom & vbTab & "( " _
                     & sSqlSearch.ToString & ") ab", False, 60)
                     'Change for PO_DD
-                    Call ExecuteQuery(" select * into " & sSqlTmp & "2 from " & vbTab & "( " _
+                    Call ExecuteQuery(sSqlInto & sSqlTmp & "2" & sSqlIntoFrom & vbTab & "( " _
                     & sSqlPoDd.ToString & ") ab", False, 60)
                 Else
                     Call ExecuteQuery("insert into  " & sSqlTmp & "1 select * from ( " _
@@ -187,10 +191,10 @@ Partial Public Class clsReport5
                     sSqlSearch.Append(" and crdr = 1 ")
                     sSqlPoDd.Append(" and crdr = 3 and branchcode <> transactioncode")
                     If bytCur = 0 Then
-                        Call ExecuteQuery(" select * into " & sSqlTmp & "1 from " & vbTab & "( " _
+                        Call ExecuteQuery(sSqlInto & sSqlTmp & "1" & sSqlIntoFrom & vbTab & "( " _
                         & sSqlSearch.ToString & ") ab", False, 60)
                         'Change for PO_DD
-                        Call ExecuteQuery(" select * into " & sSqlTmp & "2 from " & vbTab & "( " _
+                        Call ExecuteQuery(sSqlInto & sSqlTmp & "2" & sSqlIntoFrom & vbTab & "( " _
                         & sSqlPoDd.ToString & ") ab", False, 60)
                     Else
                         Call ExecuteQuery("insert into  " & sSqlTmp & "1 select * from ( " _
@@ -280,11 +284,11 @@ Partial Public Class clsReport5
 
                     ' TrnDate and crdr are constants, so the grouping at the end collapses each
                     ' account's rows into one line per currency. On Oracle this create-table text
-                    ' is not run here and is itself the returned string.
-                    sSql1.Append(" create table " & sSqlTmp & " as select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
-                    ' For base types 1 and 2 Pan is an empty literal; otherwise it comes from the
-                    ' joined customer.
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ,ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")
+                    ' is run first and the grouped query is returned.
+                    sSql1.Append(" create table " & sSqlTmp & " as select " & " m.currencycode, ' ' as TrnDate , m.acno , 0 as crdr, ")
+                    ' For base types 1 and 2 Pan is a blank literal (Oracle refuses a created column
+                    ' from ''); otherwise it comes from the joined customer.
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " ' ' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
 
                     ' On Oracle, transfer legs (crdr 3 and 6) count only when VoucherTakenFrom is
                     ' 13.
@@ -296,20 +300,31 @@ Partial Public Class clsReport5
                     Else
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
                     End If
-                    ' The account range is always applied here, unlike the earlier filters, which
-                    ' need both ends above 0. With stAcno 0 this becomes "between 0 and EnAcno".
-                    sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                        EnAcno & " ")
+                    ' The account range is applied unless both ends are 0, which means all
+                    ' accounts, as in the earlier filters.
+                    If Not (stAcno = 0 And EnAcno = 0) Then
+                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
+                            EnAcno & " ")
+                    Else
+                        sSql1.Append(" where 1 = 1 ")
+                    End If
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and (m.crdr in (1,4) or (m.crdr in (3,6) and m.VoucherTakenFrom = 13)) ")
                     ' Accounts with status 9 are left out unless their closing date is on or after
                     ' EnDate. Missing status counts as 0.
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.authorised = 1 and m.status = 0 and m.acno = a.acno  and m.actype = a.actype  ")
                     sSql1.Append(sSqlAc + sSqlCond)
+                    ExecuteQuery(sSql1.ToString, False, 180)
+
+                    sSql1.Length = 0
+                    sSql1.Append("Select acno ")
+                    sSql1.Append("from " + sSqlTmp)
+                    sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
+                    sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
 
                 Case Else
                     sSql1.Append(" select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ,ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
 
                     sSql1.Append(" (case when m.crdr = 1 then m.Amount else 0 end) as Deposit,")
                     sSql1.Append(" (case when m.crdr = 4 then m.Amount else 0 end ) as WithDrawn , a.openingdate ")
@@ -321,8 +336,12 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                    EnAcno & " ")
+                    If Not (stAcno = 0 And EnAcno = 0) Then
+                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
+                        EnAcno & " ")
+                    Else
+                        sSql1.Append(" where 1 = 1 ")
+                    End If
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     ' SQL Server totals come from two parts: direct crdr 1 and 4 rows, plus the
                     ' crdr 3 and 6 rows in the union below.
@@ -331,7 +350,7 @@ Partial Public Class clsReport5
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.acno = a.acno  and m.actype = a.actype ")
                     sSql1.Append(sSqlAc + sSqlCond)
                     sSql1.Append(" union all select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ,ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
                     ' Transfer legs count only if their TrnDate and TDBatchNumber batch also holds
                     ' a crdr 1 or 4 entry, which is what the m2 join enforces. Their side is then
                     ' taken from crdr: 3 or below is a deposit, 4 or above a withdrawal.
@@ -346,8 +365,12 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                        EnAcno & " ")
+                    If Not (stAcno = 0 And EnAcno = 0) Then
+                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
+                            EnAcno & " ")
+                    Else
+                        sSql1.Append(" where 1 = 1 ")
+                    End If
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and m.crdr in (3,6)" & " and m.TransactionCode <> m.branchcode " & _
                         "and m.TrnDate = m2.TrnDate and m.TDBatchNumber = m2.TDBatchNumber")
