@@ -198,10 +198,10 @@ Partial Public Class ClsReportHO
                     strsql.Append(" inner join BranchMaster b ")
                     ' Oracle concatenates with ||, and other databases use +.
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%') " & _
+                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%' or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) || ',%') " & _
                                       " and b.Code=" & mBranchCode)
                     Else
-                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%') " & _
+                        strsql.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%' or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) + ',%') " & _
                                       " and b.Code=" & mBranchCode)
                     End If
                 End If
@@ -215,13 +215,13 @@ Partial Public Class ClsReportHO
                 ' 0. Any other value applies no status filter.
                 If pRepType = 1 Then
                     cr.Append(" (Not Responded)")
-                    strsql.Append(" and isnull(g.IsProcessed,0)=0 ")
+                    strsql.Append(" and " & GetIsNullForSQL() & "(g.IsProcessed,0)=0 ")
                 ElseIf pRepType = 2 Then
                     cr.Append(" (Responded - Processed)")
-                    strsql.Append(" and isnull(g.IsProcessed,0)=1 ")
+                    strsql.Append(" and " & GetIsNullForSQL() & "(g.IsProcessed,0)=1 ")
                 ElseIf pRepType = 3 Then
                     cr.Append(" (Responded - Not Processed)")
-                    strsql.Append(" and isnull(g.IsProcessed,0)=2 ")
+                    strsql.Append(" and " & GetIsNullForSQL() & "(g.IsProcessed,0)=2 ")
                 End If
 
 
