@@ -146,14 +146,14 @@ Public Class dCashDepoScrollMst
                     qurstring.Append(" inner join BranchMaster b ")
                     If (DBType = 2) Then
                         ' smsreqcodelist holds comma-separated city names. The like patterns match
-                        ' the city at the end or the start of that list. DBType 2 joins strings
+                        ' the city at the end, the start or the middle of that list. DBType 2 joins strings
                         ' with ||, the others with +.
                         qurstring.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName)" _
-                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%') " _
+                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) || ',%' or UPPER(b.smsreqcodelist) like '%,' || UPPER(g.CityName) || ',%') " _
                                         & " and b.Code=" & pBranchCode)
                     Else
                         qurstring.Append(" on (UPPER(b.smsreqcodelist) = UPPER(g.CityName) or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName)" _
-                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%') " _
+                                        & " or UPPER(b.smsreqcodelist) like UPPER(g.CityName) + ',%' or UPPER(b.smsreqcodelist) like '%,' + UPPER(g.CityName) + ',%') " _
                                         & " and b.Code=" & pBranchCode)
                     End If
                 End If
