@@ -44,6 +44,9 @@ Partial Public Class clsReport5
         Dim pTableNameHOAcc As String = String.Empty
 
         Try
+            ' (mCurrencyCode & "") turns Nothing into "", so Trim and ToUpper cannot fail. From
+            ' here on "all" in any letter case counts as ALL for every currency filter.
+            mCurrencyCode = (mCurrencyCode & "").Trim.ToUpper
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 pTempTable = "tmpAbTenLac" & Now.ToString("hhmmss") & Int(Rnd() * 1000)
             Else
@@ -153,10 +156,8 @@ Partial Public Class clsReport5
                     strTransSQL_D_D.Append("or acno in(select acno from " & pTableNameHOAcc & "))")
                 End If
 
-                ' The currency is compared as passed in, before the trim and upper-casing done
-                ' further down. Only an exact "" or "ALL" skips the filter here; Nothing also
-                ' skips it, since VB compares Nothing equal to "". Quotes are doubled so the code
-                ' stays a single SQL literal.
+                ' The currency was trimmed and upper-cased at the start, so "" or "ALL" skips
+                ' the filter here. Quotes are doubled so the code stays a single SQL literal.
                 If Not mCurrencyCode = "" And Not mCurrencyCode = "ALL" Then
                     strTransSQL.Append(" and currencycode = '" & mCurrencyCode.Replace("'", "''") & "' ")
                     strTransSQL_D_Temp.Append(" and currencycode = '" & mCurrencyCode.Replace("'", "''") & "' ")
@@ -344,10 +345,6 @@ Partial Public Class clsReport5
                 pStrAccType = " and a.actype between " & stAcType & " and " & enAcType & " "
             End If
 
-
-            ' (mCurrencyCode & "") turns Nothing into "", so Trim and ToUpper cannot fail. From
-            ' here on "all" in any letter case counts as ALL for the account filter.
-            mCurrencyCode = (mCurrencyCode & "").Trim.ToUpper
             If Not mCurrencyCode = "" And Not mCurrencyCode = "ALL" Then
                 pStrAccType = pStrAccType & " and a.currencycode = '" & mCurrencyCode.Replace("'", "''") & "' "
             End If
