@@ -26,6 +26,16 @@ Public Class CBSDataTests
     End Sub
 
     <Fact>
+    Public Sub CashBookOfTheSecondLayoutClosesWithTheDaysPayments()
+        Dim dt As New DataTable("CashBook")
+        dt.Columns.Add("AcNo", GetType(Double))
+        ' Opening 700 with receipts of 300 passed as 1000, payments 200: closing 1000 - 200.
+        Dim rpt As ReportDocument = New ClsReportBr1(False).GetCashBookRsCYTENOR(dt, #6/10/2024#, 1000D, 300D, 200D, "INR", #6/10/2024#, 1, "TELLER1", 3)
+        Assert.Equal("700.00", Text(rpt, "OpenBal"))
+        Assert.Equal("800.00", Text(rpt, "CloseBal"))
+    End Sub
+
+    <Fact>
     Public Sub BusinessMessageComesFromTheResourcesWithItsValues()
         Dim db As New DataCommon
         Assert.Equal(" Account number cannot be zero.", db.GetBusinessMessage(DataCommon.BusinessResource.CommonResource, "Msg0002"))
