@@ -266,7 +266,7 @@ Partial Public Class clsReport5
                 End Select
 
                 stb.Append(" From " & strDbNameFOR_STAT & "  SH, BranchMaster BM, AccountType AT, Accounts AM ")
-                stb.Append(" Where SH.AcNo = AM.Acno And AM.AcType = AT.Code And AM.BranchCode = BM.Code  and AT.Code between " & sAcType & " and " & eAcType)
+                stb.Append(" Where SH.AcNo = AM.Acno And AM.AcType = AT.Code And AM.BranchCode = BM.Code  and AM.Basetype = AT.BaseType and AM.currencyCode = AT.CurrencyCode and AT.Code between " & sAcType & " and " & eAcType)
                 stb.Append(" and AM.CustomerNumber between " & mlngStCustNo & " and " & mlngEnCustNo)
 
                 stb.Append(" And AM.BranchCode = BM.Code And BM.Code Between " & sBranch & " And " & eBranch)
