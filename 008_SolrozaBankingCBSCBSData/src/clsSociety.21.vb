@@ -30,8 +30,8 @@ Partial Public Class clsSociety
                    & "first=case when b.basetype=5 then " _
                    & " case when abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate))) <= " & CStr(mSlab(1)) _
                    & " and abs(datediff(yy,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate)))<>0" _
-                   & "  then ((dueprinciple + " _
-                   & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end " _
+                   & "  then ((recprinciple + " _
+                   & " reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end " _
                    & "else  " & GetIsNullForSQL() & "((select (sum(clearbalance)) " _
                    & " from accountmaster where acno=a.acno " _
                    & " and acno in (select acno from limitaccount where acno =a.acno  and datediff( " _
@@ -102,8 +102,8 @@ Partial Public Class clsSociety
                    & " and acno in (select distinct acno from " _
                    & " limitaccount where acno =a.acno and " & GetIsNullForSQL() & "(status,0)<>9 and datediff(yy,Renewaldate,'" & mForDate.ToString(SQLDATEFORMAT(False)) & "')>" & CStr(mSlab(5)) & " and Renewaldate<'" & mForDate.ToString(SQLDATEFORMAT(False)) & "')) end, " _
                    & " b.basetype into " & strTable1 _
-                   & " from accounts a,accounttype b,loandetails c " _
-                   & " Where a.AcType = b.code And a.acno*= c.acno " _
+                   & " from accounttype b,accounts a left outer join loandetails c on a.acno = c.acno " _
+                   & " Where a.AcType = b.code " _
                    & " and " & GetIsNullForSQL() & "(a.status,0)<>9 and b.code in (" & mAcType & ") "
         ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
             strSQL = " create table " & strTable1 & " as select a.acno as acno,a.name,b.code as AcCode,b.alphacode,b.accountname,  " _
@@ -116,8 +116,8 @@ Partial Public Class clsSociety
                    & " where  NVL (status,0)<>9 and acno=a.acno) end AS Overduedate,   " _
                    & " case when b.basetype=5 then  case when  " _
                    & " ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))) <=  " & CStr(mSlab(1)) & "  and  " _
-                   & "ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT)))<>0  then ((dueprinciple +  " _
-                   & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end else   NVL ((select (sum(clearbalance))  " _
+                   & "ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT)))<>0  then ((recprinciple +  " _
+                   & " reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end else   NVL ((select (sum(clearbalance))  " _
                    & " from accountmaster where acno=a.acno  and acno in (select acno from limitaccount where acno =a.acno  " _
                    & " AND CAST(TO_CHAR (CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(Renewaldate,'YYYY') AS INT) <= " & CStr(mSlab(1)) & "  " _
                    & " and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')),0) end AS first,  case when b.basetype=5 then  case when  " _
@@ -205,8 +205,8 @@ Partial Public Class clsSociety
                    & " where  NVL (status,0)<>9 and acno=a.acno) end AS Overduedate,   " _
                    & " case when b.basetype=5 then  case when  " _
                    & " ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))) <=  " & CStr(mSlab(1)) & "  and  " _
-                   & "ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT)))<>0  then ((dueprinciple +  " _
-                   & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end else   NVL ((select (sum(clearbalance))  " _
+                   & "ABS((CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT)))<>0  then ((recprinciple +  " _
+                   & " reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end else   NVL ((select (sum(clearbalance))  " _
                    & " from accountmaster where acno=a.acno  and acno in (select acno from limitaccount where acno =a.acno  " _
                    & " AND CAST(TO_CHAR (CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT) - CAST(TO_CHAR(Renewaldate,'YYYY') AS INT) <= " & CStr(mSlab(1)) & "  " _
                    & " and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')),0) end AS first,  case when b.basetype=5 then  case when  " _
