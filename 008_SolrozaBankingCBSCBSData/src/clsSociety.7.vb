@@ -60,7 +60,7 @@ Partial Public Class clsSociety
                    " where " & GetIsNullForSQL() & "(status,0)<>9 and acno=a.acno) end, " & _
                    " first=case when b.basetype=5 then  case when abs(datediff(yy,'" & GetDateStringForSQL(mForDate, False) & "',dateadd(yy,( C.Paidinstalment)," & _
                    "c.firstinstdate))) <= 1 and abs(datediff(yy,'" & GetDateStringForSQL(mForDate, False) & "'," & _
-                   "dateadd(yy,( C.Paidinstalment),c.firstinstdate)))<>0  then ((dueprinciple +  duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end else  " & GetIsNullForSQL() & "((select (sum(clearbalance)) " & _
+                   "dateadd(yy,( C.Paidinstalment),c.firstinstdate)))<>0  then ((recprinciple +  reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end else  " & GetIsNullForSQL() & "((select (sum(clearbalance)) " & _
                    " from accountmaster where acno=a.acno  and acno in (select acno from limitaccount where acno =a.acno  and datediff(" & _
                    "  yy,Renewaldate,'" & GetDateStringForSQL(mForDate, False) & "')<=1 and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')),0) end,  " & _
                    "NoOfAcfirst=case when b.basetype=5 then  case when abs(datediff(yy,'" & GetDateStringForSQL(mForDate, False) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate)))" & _
@@ -102,7 +102,7 @@ Partial Public Class clsSociety
                    "((select (sum(clearbalance)) from accountmaster where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9  and acno in (select distinct acno  from limitaccount where acno =a.acno and " & GetIsNullForSQL() & "(status,0)<>9 and datediff(yy,Renewaldate,'" & GetDateStringForSQL(mForDate, False) & "')>5 and Renewaldate  <'" & GetDateStringForSQL(mForDate, False) & "')),0) end,  " & _
                    "NoOfAcSix=case when b.basetype=5 then  case when abs(datediff(yy,'" & GetDateStringForSQL(mForDate, False) & "',dateadd(yy,( C.Paidinstalment),c.firstinstdate)))  > 5 then (select count(*) from LoanDetails where  acno=c.acno) else  0 end else (select count(*) " & _
                    "from accounts where acno=a.acno and " & GetIsNullForSQL() & "(status,0)<>9  and acno in (select distinct acno from  limitaccount where acno =a.acno and " & GetIsNullForSQL() & "(status,0)<>9 and datediff(yy,Renewaldate,'" & GetDateStringForSQL(mForDate, False) & "')>5 and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')) end,  b.basetype " & _
-                   "into " & sTableName & " from accounts a,accounttype b,loandetails c  Where a.AcType = b.code And a.acno*= c.acno  and " & GetIsNullForSQL() & "(a.status,0)<>9 and b.alphacode in ('" & sAcTypeList & "') "
+                   "into " & sTableName & " from accounttype b,accounts a left outer join loandetails c on a.acno = c.acno  Where a.AcType = b.code  and " & GetIsNullForSQL() & "(a.status,0)<>9 and b.alphacode in ('" & sAcTypeList & "') "
         ElseIf DBType = EnumClass.DataBaseTypeEnum.Oracle Then
             ' On Oracle the table is built in two steps. This statement runs immediately and
             ' creates the empty table. sSQL is then overwritten with the INSERT, and only that
@@ -131,11 +131,11 @@ Partial Public Class clsSociety
             ' the amount in no band.
             sSQL = sSQL & " abs(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY')-TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY'))    <= 1 and  "
             sSQL = sSQL & "abs(CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT)- "
-            sSQL = sSQL & "CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))   <>0  then ((dueprinciple +  "
+            sSQL = sSQL & "CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))   <>0  then ((recprinciple +  "
             ' NVL turns a missing sum into 0 when the account has no limit in this band. Without
             ' it, one empty band would make the row's band total null and the row would be dropped
             ' by the filter.
-            sSQL = sSQL & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end else   NVL ((select (sum(clearbalance))  "
+            sSQL = sSQL & " reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end else   NVL ((select (sum(clearbalance))  "
             sSQL = sSQL & " from accountmaster where acno=a.acno  and acno in (select acno from limitaccount where acno =a.acno  and  "
             sSQL = sSQL & " CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT)-CAST(TO_CHAR(Renewaldate,'YYYY') AS INT)<=1 and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')),0) end AS first,   "
             sSQL = sSQL & "case when b.basetype=5 then  case when  "
@@ -144,8 +144,8 @@ Partial Public Class clsSociety
             sSQL = sSQL & " acno=a.acno  and  "
             sSQL = sSQL & " CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT)-CAST(TO_CHAR(Renewaldate,'YYYY') AS INT)<=1  "
             sSQL = sSQL & " and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "'))  end AS NoOfAcfirst,   "
-            ' Bands second to Six use received minus due, the opposite order from first and from
-            ' overdue. This sign decides which rows pass the < 0 filter applied when
+            ' Bands first to Six use received minus due, the opposite order from overdue. This
+            ' sign decides which rows pass the < 0 filter applied when
             ' mWithoutAccess is False.
             sSQL = sSQL & "case when b.basetype=5 then  case when  "
             sSQL = sSQL & "abs(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY')-TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY'))    <= 2 and  "
@@ -223,7 +223,7 @@ Partial Public Class clsSociety
             sSQL = sSQL & "    and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')) end AS NoOfAcSix,  b.basetype  "
             ' (+) on c marks loandetails as the optional side of an outer join. Accounts with no
             ' loandetails row still appear, and their c columns are null, which is the same effect
-            ' as *= in the SQL Server block.
+            ' as the left outer join in the SQL Server block.
             sSQL = sSQL & "from accounts a,accounttype b,loandetails c  Where a.AcType = b.code And a.acno= c.acno(+)  "
             sSQL = sSQL & " and  NVL (a.status,0)<>9  "
             sSQL = sSQL & " and b.alphacode in ('" & sAcTypeList & "')  "
@@ -249,8 +249,8 @@ Partial Public Class clsSociety
             sSQL = sSQL & " case when b.basetype=5 then  case when  "
             sSQL = sSQL & " abs(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY')-TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY'))    <= 1 and  "
             sSQL = sSQL & "abs(CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT)- "
-            sSQL = sSQL & "CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))   <>0  then ((dueprinciple +  "
-            sSQL = sSQL & " duecharges+dueInterest)-(recprinciple+reccharges+recInterest)) else 0 end else   NVL ((select (sum(clearbalance))  "
+            sSQL = sSQL & "CAST(TO_CHAR(ADD_MONTHS(c.firstinstdate,C.Paidinstalment*12),'YYYY') AS INT))   <>0  then ((recprinciple +  "
+            sSQL = sSQL & " reccharges+recInterest)-(dueprinciple+duecharges+dueInterest)) else 0 end else   NVL ((select (sum(clearbalance))  "
             sSQL = sSQL & " from accountmaster where acno=a.acno  and acno in (select acno from limitaccount where acno =a.acno  and  "
             sSQL = sSQL & " CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mForDate, False) & "' AS DATE),'YYYY') AS INT)-CAST(TO_CHAR(Renewaldate,'YYYY') AS INT)<=1 and Renewaldate<'" & GetDateStringForSQL(mForDate, False) & "')),0) end AS first,   "
             sSQL = sSQL & "case when b.basetype=5 then  case when  "
@@ -356,9 +356,8 @@ Partial Public Class clsSociety
                 ' aliases in the build statements.
                 dtFullTable = OpenDataTable("select * from " & sTableName & " where (first+second+third+fourth+five+six)<>0 and Overduedate<'" & GetDateStringForSQL(mForDate, False) & "' order by acno ", "", True)
             Else
-                ' In this mode only rows whose band total is below zero are kept. Bands second to
-                ' Six compute received minus due, so an unpaid balance there is negative. Band
-                ' first computes due minus received.
+                ' In this mode only rows whose band total is below zero are kept. Bands first to
+                ' Six compute received minus due, so an unpaid balance there is negative.
                 dtFullTable = OpenDataTable("Select * from " & sTableName & " where (first+second+third+fourth+five+six)<0  and Overduedate<'" & GetDateStringForSQL(mForDate, False) & "' order by acno", "", True)
             End If
             ' When no rows qualify, the function returns Nothing and blnData is not changed.
