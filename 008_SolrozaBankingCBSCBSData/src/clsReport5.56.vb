@@ -199,6 +199,9 @@ Partial Public Class clsReport5
                 CType(objCall.m_Report.ReportDefinition.ReportObjects("txtUser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User Id : " & Trim(userid) & "/" & Trim(Str(terminalid))
                 CType(objCall.m_Report.ReportDefinition.ReportObjects("txtSysDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date : " & mworkingdate.ToString("dd/MM/yyyy")
 
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return objCall.m_Report
@@ -252,9 +255,9 @@ Partial Public Class clsReport5
             ' mNpaCode set, it matches that single code. With mNpaCode zero, no NPA code
             ' filter applies, even if mToNPACode is set.
             If mNpaCode <> 0 And mToNPACode <> 0 Then
-                strCondition = IIf(strCondition = "", " And NPACode between " & mNpaCode & " And " & mToNPACode, " and NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
+                strCondition = IIf(strCondition = "", " And NPACode between " & mNpaCode & " And " & mToNPACode, strCondition & " and NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
             ElseIf mNpaCode <> 0 Then
-                strCondition = IIf(strCondition = "", " And NPACode =" & mNpaCode, " and NPACode = " & mNpaCode)
+                strCondition = IIf(strCondition = "", " And NPACode =" & mNpaCode, strCondition & " and NPACode = " & mNpaCode)
             End If
 
             ' The account type range is applied only when both bounds are positive; otherwise
