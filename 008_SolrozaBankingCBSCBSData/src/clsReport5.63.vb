@@ -34,11 +34,10 @@ Partial Public Class clsReport5
                             " select 'M.T/T.T' as Particulars,count(*) as NoofCases,isnull(sum(d.amount),0) as Amount,isnull(sum(commission),0) as Commission,isnull(sum(Exchange),0) as OtherCharges from trnremitdetails t," & strTable & "  d where SUBTRCODE in ('MT','TT') and d.auto=t.auto and d.trndate=t.trndate and d.trndate = '" & GetDateStringForSQL(iForDate, False) & "' and d.branchcode = " & mbranchcode & "  union all " & _
                             " select 'R.T.G.S.' as particulars,count(*) as Noofcases,isnull(sum(TransAmount),0) as Amount,0 as Commission,0 as Othercharges from RTGSOutTransactions where trndate = '" & GetDateStringForSQL(iForDate, False) & "' and branchcode = " & mbranchcode
                 Else
-                    ' For the head office branch every line covers all branches, except the
-                    ' solvency certificate line, which still filters by mbranchcode.
+                    ' For the head office branch every line covers all branches.
                     strSQL = "select 'Bank Gaurantee' as Particulars,count(*) as NoOfcases,isnull(sum(Amount),0) as Amount,isnull(sum(Commission),0) as Commission,isnull(sum(othercharges),0) as OtherCharges from guaranteeissue where issuedate = '" & GetDateStringForSQL(iForDate, False) & "' union all " & _
                            " select 'Letter of Credit' as Particulars,count(*) as NoofCases,isnull(sum(amount),0) as Amount,isnull(sum((amount*commissionper)/100),0) as Commission,isnull(sum(OtherCharges),0) as OtherCharges  from lcmaster where lcdate = '" & GetDateStringForSQL(iForDate, False) & "' union all " & _
-                           " select 'Solvency Certificate' as Particulars,count(*) as Noofcases,0 as Amount,0 as Commission,0 as Othercharges from solvencycertificate where certificatedate = '" & GetDateStringForSQL(iForDate, False) & "' and branchcode = " & mbranchcode & "  union all " & _
+                           " select 'Solvency Certificate' as Particulars,count(*) as Noofcases,0 as Amount,0 as Commission,0 as Othercharges from solvencycertificate where certificatedate = '" & GetDateStringForSQL(iForDate, False) & "' union all " & _
                            " select 'D.D' as Particulars,count(*) as NoofCases,isnull(sum(d.amount),0) as Amount,isnull(sum(commission),0) as Commission,isnull(sum(Exchange),0) as OtherCharges from trnremitdetails t," & strTable & "  d where SUBTRCODE = 'DD' and d.auto=t.auto and d.trndate=t.trndate and d.trndate = '" & GetDateStringForSQL(iForDate, False) & "' union all " & _
                            " select 'M.T/T.T' as Particulars,count(*) as NoofCases,isnull(sum(d.amount),0) as Amount,isnull(sum(commission),0) as Commission,isnull(sum(Exchange),0) as OtherCharges from trnremitdetails t," & strTable & "  d where SUBTRCODE in ('MT','TT') and d.auto=t.auto and d.trndate=t.trndate and d.trndate = '" & GetDateStringForSQL(iForDate, False) & "' union all " & _
                            " select 'R.T.G.S.' as particulars,count(*) as Noofcases,isnull(sum(TransAmount),0) as Amount,0 as Commission,0 as Othercharges from RTGSOutTransactions where trndate = '" & GetDateStringForSQL(iForDate, False) & "'"
@@ -56,6 +55,9 @@ Partial Public Class clsReport5
                 Catch ex As Exception
 
                 End Try
+            Else
+                blnData = False
+                Return Nothing
             End If
             blnData = True
             Return reportObj.m_Report
@@ -141,7 +143,7 @@ Partial Public Class clsReport5
             End If
             Return OpenDataTable(strSql, "", True)
         Catch ex As Exception
-
+            Throw LANVOVEXError(ex, "GetBankMISDataList", g_modName, True)
         End Try
     End Function
 
