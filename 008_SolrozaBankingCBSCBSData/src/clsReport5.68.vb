@@ -118,16 +118,15 @@ Partial Public Class clsReport5
 
             Select Case DBType
                 Case Enums.EnumClass.DataBaseTypeEnum.SQLServer
-                    ' Unsent rows have no SMSSentDate, and a null never satisfies BETWEEN, so for
+                    ' Unsent rows have no SMSSentDate, so their entry date stands in for it. For
                     ' status 3 this date filter is left off.
                     If iStatus <> 3 Then
-                        strSQL.Append(" And convert(datetime,convert(varchar(12),A.SMSSentDate,101),101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                        strSQL.Append(" And convert(datetime,convert(varchar(12),isnull(A.SMSSentDate,A.Entrydate),101),101) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     End If
                 Case Enums.EnumClass.DataBaseTypeEnum.Oracle
+                    strSQL.Append(" And trunc(A.EntryDate) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     If iStatus <> 3 Then
-                        strSQL.Append(" And trunc(A.SMSSentDate) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
-                    Else
-                        strSQL.Append(" And trunc(A.EntryDate) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
+                        strSQL.Append(" And trunc(nvl(A.SMSSentDate,A.Entrydate)) Between '" & GetDateStringForSQL(SDate, False) & "' And '" & GetDateStringForSQL(EDate, False) & "'")
                     End If
             End Select
             If alertType > 0 Then
@@ -142,7 +141,7 @@ Partial Public Class clsReport5
                 Case 1
                     strSQL.Append(" And " & IsNullFunctionForSQL & "(A.SentStatus,0) = 1")
                 Case 2
-                    strSQL.Append(" And " & IsNullFunctionForSQL & "(A.SentStatus,0) = 0")
+                    strSQL.Append(" And A.SentStatus = 0")
                 Case 3
                     strSQL.Append(" And A.SentStatus is null")
                 Case 4
