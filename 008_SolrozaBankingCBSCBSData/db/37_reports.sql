@@ -115,7 +115,6 @@ CREATE TABLE VehicleSecurity (
   RegistrationNumber varchar(30),
   Regno varchar(30),
   RegDate datetime,
-  Registrationdate datetime,
   ChasisNumber varchar(50),
   EngineNo varchar(50),
   Amount money,
