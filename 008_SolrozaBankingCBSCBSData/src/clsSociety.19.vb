@@ -265,25 +265,21 @@ Partial Public Class clsSociety
                     End If
                 Next
             End If
-            Try
-                If mytable.Rows.Count <= 0 Then
-                    blnData = False
-                    Return Nothing
-                End If
+            If mytable.Rows.Count <= 0 Then
+                blnData = False
+                Return Nothing
+            End If
 
-                If myReport.GetReport(11019, Enums.EnumClass.RptFileTypeEnum.ReportCrystal) Then
-                    myReport.m_Report.Database.Tables(0).SetDataSource(mytable)
+            If myReport.GetReport(11019, Enums.EnumClass.RptFileTypeEnum.ReportCrystal) Then
+                myReport.m_Report.Database.Tables(0).SetDataSource(mytable)
 
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "MR No.7 : Purpose-wise Statement Showing the Progress Report under Petty Traders Loan during : :- " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy") & " "
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), TextObject).Text = "User ID  : " & mUserId & " / " & mTerminalId
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtBrName"), TextObject).Text = gStrRepHeader
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "MR No.7 : Purpose-wise Statement Showing the Progress Report under Petty Traders Loan during : :- " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy") & " "
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), TextObject).Text = "User ID  : " & mUserId & " / " & mTerminalId
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtBrName"), TextObject).Text = gStrRepHeader
 
-                    GetDCBPurposewiseLoanReport = myReport.m_Report
-                    blnData = True
-                End If
-            Catch ex As Exception
-                Throw
-            End Try
+                GetDCBPurposewiseLoanReport = myReport.m_Report
+                blnData = True
+            End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposewiseLoanReport", g_modName)
         End Try
