@@ -85,7 +85,6 @@ Partial Public Class ClsReportHO
     Public Function GetHONPAAlert(ByVal dt As DataTable, ByVal period As Integer, ByVal userid As String, ByVal terminalid As Integer, ByVal pblBankName As String, ByVal pblCityName As String, ByVal pblbranchname As String, ByVal workingdate As Date) As ReportDocument
         Dim mstrSelQuery As String = ""
         Dim ReportDoc As clsCallReport = New clsCallReport()
-        Dim rset As DataTable = New DataTable
         Try
 
             If ReportDoc.GetReport(9028, RptFileTypeEnum.PDF, True) = True Then
@@ -110,11 +109,6 @@ Partial Public Class ClsReportHO
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetHONPAAlert", g_modName, True)
         Finally
-            If Not rset Is Nothing Then
-                rset.Clear()
-                rset.Dispose()
-                rset = Nothing
-            End If
             If Not ReportDoc Is Nothing Then
                 ReportDoc = Nothing
             End If
