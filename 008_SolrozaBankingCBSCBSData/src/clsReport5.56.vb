@@ -255,9 +255,9 @@ Partial Public Class clsReport5
             ' mNpaCode set, it matches that single code. With mNpaCode zero, no NPA code
             ' filter applies, even if mToNPACode is set.
             If mNpaCode <> 0 And mToNPACode <> 0 Then
-                strCondition = IIf(strCondition = "", " And NPACode between " & mNpaCode & " And " & mToNPACode, strCondition & " and NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
+                strCondition = strCondition & " And NPACode between " & mNpaCode & " And " & mToNPACode
             ElseIf mNpaCode <> 0 Then
-                strCondition = IIf(strCondition = "", " And NPACode =" & mNpaCode, strCondition & " and NPACode = " & mNpaCode)
+                strCondition = strCondition & " And NPACode =" & mNpaCode
             End If
 
             ' The account type range is applied only when both bounds are positive; otherwise
