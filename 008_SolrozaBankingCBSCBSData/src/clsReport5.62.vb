@@ -39,6 +39,12 @@ Partial Public Class clsReport5
             bnkNature = CByte(getBankNature())
             If strCurrency = "" Then strCurrency = "ALL"
             If bnkNature = 15 AndAlso Not varWorkingDate = mDate Then
+                ' Order 2 narrows both CTEs to the account base type, account range and currency.
+                Dim strCteFilter As String = ""
+                If mOrder = 2 Then
+                    strCteFilter = " and a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno
+                    If strCurrency <> "ALL" Then strCteFilter = strCteFilter & " and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'"
+                End If
                 ' The NPA code is the one recorded on mDate, or else the latest one recorded
                 ' before mDate. Joining to OverDueHistory gives one row per history row, so
                 ' distinct keeps one row per account.
@@ -47,8 +53,7 @@ Partial Public Class clsReport5
                 mSQlStr.Append(" (select " & GetIsNullForSQL() & "(npacode,0) from OverDueHistory where acno = a.acno ")
                 mSQlStr.Append(" and trndate = (select max(trndate) from OverDueHistory where trndate < '" & GetDateStringForSQL(mDate, False) & "' and acno = a.acno))) npacode ")
                 mSQlStr.Append(" from accounts a,OverDueHistory O where 1 = 1")
-                If mOrder = 2 Then mSQlStr.Append(" and a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
-                If mOrder = 2 AndAlso strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
+                mSQlStr.Append(strCteFilter)
                 mSQlStr.Append(" and a.Acno = o.acno), acBal as (select acno, ")
                 ' Balance on mDate is that day's closing balance. Failing that, it is the opening
                 ' balance of the first later Balances row, and failing that, the account's opening
@@ -60,8 +65,7 @@ Partial Public Class clsReport5
                 mSQlStr.Append(" From Balances b2 where b1.Acno = b2.Acno and b1.BranchCode = b2.BranchCode and Trndate > '")
                 mSQlStr.Append(GetDateStringForSQL(mDate, False) & "') and BranchCode = A.BranchCode),a.openingbalance)) balance ")
                 mSQlStr.Append(" from accounts a where 1 = 1")
-                If mOrder = 2 Then mSQlStr.Append(" and a.BaseType between " & iFromBaseType & " And " & iToBaseType & " and A.Acno Between " & mFromAcno & " and " & mToAcno)
-                If mOrder = 2 AndAlso strCurrency <> "ALL" Then mSQlStr.Append(" and A.CurrencyCode='" & Replace(strCurrency, "'", "''") & "'")
+                mSQlStr.Append(strCteFilter)
                 mSQlStr.Append(" )")
             End If
             mSQlStr.Append(" Select " & mOrder & " as ReportOrder, c.code as CustNo, case when c.BaseType = 1 then 'Individual' " & _
