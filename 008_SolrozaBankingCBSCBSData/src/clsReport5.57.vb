@@ -48,16 +48,16 @@ Partial Public Class clsReport5
             ' NPACode, and the projected report filters on NPAProjectedCode.
             If mNpaCode <> 0 And mToNPACode <> 0 Then '---- For Projected
                 If mProposedOnGoing = False Then
-                    mSWhere = IIf(mSWhere = "", " And am.NPAProjectedCode between " & mNpaCode & " And " & mToNPACode, mSWhere & " and am.NPAProjectedCode BetWeen " & mNpaCode & " And " & mToNPACode)
+                    mSWhere = mSWhere & " and am.NPAProjectedCode BetWeen " & mNpaCode & " And " & mToNPACode
                 Else '---- For Actual
-                    mSWhere = IIf(mSWhere = "", " And am.NPACode between " & mNpaCode & " And " & mToNPACode, mSWhere & " and am.NPACode BetWeen " & mNpaCode & " And " & mToNPACode)
+                    mSWhere = mSWhere & " and am.NPACode BetWeen " & mNpaCode & " And " & mToNPACode
                 End If
             Else
                 If mNpaCode <> 0 Then
                     If mProposedOnGoing = False Then '---- For Projected
-                        mSWhere = IIf(mSWhere = "", " And am.NPAProjectedCode =" & mNpaCode, mSWhere & " and am.NPAProjectedCode = " & mNpaCode)
+                        mSWhere = mSWhere & " and am.NPAProjectedCode = " & mNpaCode
                     Else '---- For Actual
-                        mSWhere = IIf(mSWhere = "", " And am.NPACode =" & mNpaCode, mSWhere & " and am.NPACode = " & mNpaCode)
+                        mSWhere = mSWhere & " and am.NPACode = " & mNpaCode
                     End If
                 End If
             End If
