@@ -156,6 +156,10 @@ Partial Public Class clsReport5
                     strRepTitle = " Profit And Loss Account As On " & strRegionDate & "   " & CDate(pFDate)
                 End If
             End If
+            ' The prior-year balances of pBrCode, joined as x on the working-date paths: each
+            ' account's latest Balances row on or before curDate (with bDate empty, the cutoff
+            ' is curDate). On the head-office paths pBrCode is HOBRANCHCODE.
+            Dim prevBalances As String = "(Select b1.Acno, b1.ClosingBalance From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ")"
             ' Only the P&L with report option 3 uses template 10296 and the schedule grouping
             ' columns. Every other combination uses template 10115.
             If pGLPL = 2 AndAlso mReportOption = 3 Then
@@ -198,11 +202,8 @@ Partial Public Class clsReport5
                             tmpSQL.Append(" on c.groupid = b.groupid and b.subgroupcode = c.subgroupcode) c on c.subgroupcode = b.subgroupcode and c.groupid = b.groupid " & _
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, ClearBalance From ")
-                            ' ClosingBalance here is the prior-year figure, taken from the
-                            ' latest Balances date on or before curDate. With bDate empty,
-                            ' that cutoff is curDate.
                             tmpSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join " & _
-                                    "(Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
+                                    prevBalances & " x on a.acno = x.acno ")
 
                             ' An account with no Balances row at the cutoff keeps its current
                             ' balance; its prior-year amount becomes 0 through the null check.
@@ -248,7 +249,7 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, g.closingbalance as ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join " & _
-                                    "(Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
+                                    prevBalances & " x on x.acno = a.acno ")
 
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  " & _
                              "and g.BranchCode = " & pBrCode & " ) d on d.finalgroupcode = c.finalgroupcode " & _
@@ -351,7 +352,7 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join " & _
-                                    "(Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
+                                    prevBalances & " x on a.acno = x.acno ")
 
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  " & _
                              "and g.BranchCode = " & HOBRANCHCODE & "  ) d on d.finalgroupcode = c.finalgroupcode " & _
@@ -383,7 +384,7 @@ Partial Public Class clsReport5
                                     "Left Outer join (Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, " & _
                                     "Name, g.closingbalance as ClearBalance From ")
                             tmpSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join " & _
-                                    "(Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
+                                    prevBalances & " x on x.acno = a.acno ")
 
                             tmpSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and g.BranchCode = " & pBrCode & ") d on d.finalgroupcode = c.finalgroupcode " & _
                      "and c.subgroupcode = d.subgroupcode ")
