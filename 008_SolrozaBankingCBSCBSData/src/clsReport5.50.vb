@@ -30,6 +30,7 @@ Partial Public Class clsReport5
         Dim strOraLang As String = ""
         Dim strFirstPart As String = ""
         Dim sbAmount As String = ""
+        Dim strInline1With As String = ""
         Dim strExtraTrnTable As String = ""
         Dim mTempTbl As String = ""
         Dim strDrInterest As String = ""
@@ -114,6 +115,11 @@ Partial Public Class clsReport5
                 End If
             End If
 
+            ' The Oracle WITH clause that supplies inline1 to the back-dated balance lookups and to
+            ' the Oracle credit-balance filter in sbAmount.
+            strInline1With = " with inline1 as (SELECT   acno,openingbalance" & _
+                                "  FROM balances WHERE trndate >'" & GetDateStringForSQL(vrLStDate, False) & "' ORDER BY trndate) "
+
             ' 1 or 2 filters IsOpenEndedFD to that value, and any other value leaves the filter
             ' off.
             If mChkSecUnSec = 1 Or mChkSecUnSec = 2 Then
@@ -155,8 +161,7 @@ Partial Public Class clsReport5
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
 
                     If mchkClasiiNpa = False Then
-                        strQuery = " with inline1 as (SELECT   acno,openingbalance" & _
-                                            "  FROM balances WHERE trndate >'" & GetDateStringForSQL(vrLStDate, False) & "' ORDER BY trndate) "
+                        strQuery = strInline1With
                         strQuery = strQuery & "Select at.accountname, NVL(at.IsOpenEndedFD,0) as IsOpenEndedFD ,at.code, NPACode ,( select  NVL(l.Name,'') " & _
                                             "from	NPASubCodeMst l   where(NVL(l.NPAcode, 0) = NVL(am.NPACode, 0))  and NVL(l.NPASubcode,0) = NVL(am.NPASubcode,0))  as NPASubcodeDescr" & _
                                             ", a.BranchCode,NVL(np.classification,'') as npadescr, a.Acno, at.Alphacode ,a.name,"
@@ -210,8 +215,7 @@ Partial Public Class clsReport5
                             dtTo = CDate("31/03/" & Year(mWorkingDate) + 1)
                         End If
 
-                        strQuery = " with inline1 as (SELECT   acno,openingbalance" & _
-                                            "  FROM balances WHERE trndate >'" & GetDateStringForSQL(vrLStDate, False) & "' ORDER BY trndate) "
+                        strQuery = strInline1With
 
                         strQuery = strQuery & "Select NVL(l.InstalmentAmount,0) as InstalmentAmount ,NVL((NVL(l.DueInterest,0) - NVL(l.RecInterest,0)),0) as overInt, " & _
                                             " NVL((NVL(l.dueprinciple,0) - NVL(l.recprinciple,0)),0) as overPrincipal, " & _
@@ -693,8 +697,7 @@ Partial Public Class clsReport5
                                                     " NVL((Select sum(sd.valuen) from  SecurityData sd where sd.acno = am.acno and sd.fieldnumber = 99 and NVL(sd.valuen,0) <> 0 ),0) as Security" & _
                                                     " from accountmaster am left outer join inpaparameter np on np.code = (case when npacode = 0 or npacode is null then 1 else npacode end) and " & GetIsNullForSQL() & "(np.NPASubCode,0) = " & GetIsNullForSQL() & "(am.NPASubcode,0) " & _
                                                     ", accounts a where basetype in (4,5) and NVL(a.status,0) <> 9 and am.acno = a.acno " & Replace(sbAmount & "", "i2.", "am.") & " order by NpaCode, a.acno "
-                        strQuery = " with inline1 as (SELECT   acno,openingbalance" & _
-                                            "  FROM balances WHERE trndate >'" & GetDateStringForSQL(vrLStDate, False) & "' ORDER BY trndate) " & strQuery
+                        strQuery = strInline1With & strQuery
                     Else
                         strQuery = "Select ( select  " & GetIsNullForSQL() & "(l.Name,'') " & _
                                                     "from	NPASubCodeMst l   where(" & GetIsNullForSQL() & "(l.NPAcode, 0) = " & GetIsNullForSQL() & "(am.NPACode, 0))  and " & _
