@@ -316,6 +316,9 @@ Inherits clsCommon
                         strCrDr = " and crdr > 3"
                 End Select
 
+                ' The rows copied into the temp table, the same on both databases.
+                Dim strCopyFrom As String = " from " & StrQry & " where Status =0 and Authorised =1 " & strCrDr & " and transactioncode between " & fromBrCode & " and " & ToBrCode & " and TrnDate between '" & GetDateStringForSQL(mfromDate) & "' and '" & GetDateStringForSQL(mtoDate) & "' and actype between " & pFromAcType & " and " & pToAcType & " and acno between " & stAcNo & " and " & EnAcNo & ""
+
                 Select Case DBType
                     Case DataBaseTypeEnum.SQLServer
 
@@ -325,7 +328,7 @@ Inherits clsCommon
                         ' OpenDataTable until cnClose.
                         tempTable = "#TmpTrn" & Now.ToString("hhmmss") & Int(Rnd() * 1000) & terminalid
 
-                        strsql = "select * into " & tempTable & " from " & StrQry & " where Status =0 and Authorised =1 " & strCrDr & " and transactioncode between " & fromBrCode & " and " & ToBrCode & " and TrnDate between '" & GetDateStringForSQL(mfromDate) & "' and '" & GetDateStringForSQL(mtoDate) & "' and actype between " & pFromAcType & " and " & pToAcType & " and acno between " & stAcNo & " and " & EnAcNo & ""
+                        strsql = "select * into " & tempTable & strCopyFrom
                         ExecuteQuery(strsql)
 
                     Case DataBaseTypeEnum.Oracle
@@ -336,7 +339,7 @@ Inherits clsCommon
 
                         DropTableExist(tempTable)
 
-                        strsql = " Create Table " & tempTable & " AS select * from " & StrQry & " where Status =0 and Authorised =1 " & strCrDr & " and transactioncode between " & fromBrCode & " and " & ToBrCode & " and TrnDate between '" & GetDateStringForSQL(mfromDate) & "' and '" & GetDateStringForSQL(mtoDate) & "' and actype between " & pFromAcType & " and " & pToAcType & " and acno between " & stAcNo & " and " & EnAcNo & ""
+                        strsql = " Create Table " & tempTable & " AS select *" & strCopyFrom
 
                         ExecuteQuery(strsql, True)
 
