@@ -263,7 +263,6 @@ Partial Public Class clsReport5
                 sSqlAcType = " and m.actype between " & stAcType & " and " & enAcType & " "
                 sSqlCond = " and a.actype between " & stAcType & " and " & enAcType & " "
             End If
-            mCurrencyCode = CStr(mCurrencyCode & "").Trim.ToUpper
             If Not (mCurrencyCode = "" Or mCurrencyCode = "ALL") Then
                 sSqlCond = sSqlCond & " and a.currencycode = '" & mCurrencyCode & "' "
             End If
