@@ -277,6 +277,9 @@ Partial Public Class clsReport5
             Dim BaseDesc As String = "Consolidated Debit All(Cash/Clearing/Transfer)"
 
             sSql1.Length = 0
+            ' The account range is applied unless both ends are 0, which means all
+            ' accounts, as in the earlier filters.
+            Dim sSqlAcnoWhere As String = If(stAcno = 0 And EnAcno = 0, " where 1 = 1 ", " where m.acno between " & stAcno & " and " & EnAcno & " ")
 
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.ORACLE
@@ -299,14 +302,7 @@ Partial Public Class clsReport5
                     Else
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
                     End If
-                    ' The account range is applied unless both ends are 0, which means all
-                    ' accounts, as in the earlier filters.
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                            EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and (m.crdr in (1,4) or (m.crdr in (3,6) and m.VoucherTakenFrom = 13)) ")
                     ' Accounts with status 9 are left out unless their closing date is on or after
@@ -335,12 +331,7 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                        EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     ' SQL Server totals come from two parts: direct crdr 1 and 4 rows, plus the
                     ' crdr 3 and 6 rows in the union below.
@@ -364,12 +355,7 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                            EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and m.crdr in (3,6)" & " and m.TransactionCode <> m.branchcode " & _
                         "and m.TrnDate = m2.TrnDate and m.TDBatchNumber = m2.TDBatchNumber")
