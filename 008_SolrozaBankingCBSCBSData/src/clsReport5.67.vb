@@ -309,13 +309,6 @@ Partial Public Class clsReport5
                     ' EnDate. Missing status counts as 0.
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.authorised = 1 and m.status = 0 and m.acno = a.acno  and m.actype = a.actype  ")
                     sSql1.Append(sSqlAc + sSqlCond)
-                    ExecuteQuery(sSql1.ToString, False, 180)
-
-                    sSql1.Length = 0
-                    sSql1.Append("Select acno ")
-                    sSql1.Append("from " + sSqlTmp)
-                    sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
-                    sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
 
                 Case Else
                     sSql1.Append(" select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
@@ -361,21 +354,21 @@ Partial Public Class clsReport5
                         "and m.TrnDate = m2.TrnDate and m.TDBatchNumber = m2.TDBatchNumber")
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.acno = a.acno  and m.actype = a.actype ")
                     sSql1.Append(sSqlAc + sSqlCond)
-                    ExecuteQuery(sSql1.ToString, False, 180)
-
-                    'From the temporary table take the transactions consolidated by account
-                    'and compare the amount with the input amount condition
-                    sSql1.Length = 0
-                    ' Only acno is returned; the other grouped columns just split the totals.
-                    sSql1.Append("Select acno ")
-                    sSql1.Append("from " + sSqlTmp)
-                    sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
-                    ' Both ends of the range are inclusive. For example, deposits of 600000 and
-                    ' withdrawals of 450000 give 1050000, which is listed for the range 1000000 to
-                    ' 9999999.
-                    sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
-
             End Select
+
+            ExecuteQuery(sSql1.ToString, False, 180)
+
+            'From the temporary table take the transactions consolidated by account
+            'and compare the amount with the input amount condition
+            sSql1.Length = 0
+            ' Only acno is returned; the other grouped columns just split the totals.
+            sSql1.Append("Select acno ")
+            sSql1.Append("from " + sSqlTmp)
+            sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
+            ' Both ends of the range are inclusive. For example, deposits of 600000 and
+            ' withdrawals of 450000 give 1050000, which is listed for the range 1000000 to
+            ' 9999999.
+            sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
 
             strTmpConsCr = sSql1.ToString
         Catch ex As Exception
