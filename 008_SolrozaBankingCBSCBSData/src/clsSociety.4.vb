@@ -124,28 +124,20 @@ Partial Public Class clsSociety
                 If blnReport Then
                     ' Failures while setting the data source or header text are passed on to the
                     ' caller.
-                    Try
-                        objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Summary"
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
-                    Catch ex As Exception
-                        Throw
-                    End Try
+                    objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Summary"
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
                 Else : Return Nothing
                 End If
             Else
                 If objRpt.GetReport(11011, RptFileTypeEnum.Report, True) Then
-                    Try
-                        objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Detail"
-                        CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
-                    Catch ex As Exception
-                        Throw
-                    End Try
+                    objRpt.m_Report.Database.Tables(0).SetDataSource(mTable)
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtBrName"), TextObject).Text = gStrRepHeader
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtRepTitle"), TextObject).Text = " Statement in respect of Advances & Recoveries As On : " & mWorkingDate
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtSelection"), TextObject).Text = "Date Between :  " & mFromDate.ToString("dd/MM/yyyy") & "  To  " & mToDate.ToString("dd/MM/yyyy") & " WS-3 - Detail"
+                    CType(objRpt.m_Report.ReportDefinition.ReportObjects("txtUser"), TextObject).Text = "User ID : " & mUserId & "/" & Trim(mTerminalId)
                 Else : Return Nothing
                 End If
             End If
