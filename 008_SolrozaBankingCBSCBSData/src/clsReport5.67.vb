@@ -263,7 +263,6 @@ Partial Public Class clsReport5
                 sSqlAcType = " and m.actype between " & stAcType & " and " & enAcType & " "
                 sSqlCond = " and a.actype between " & stAcType & " and " & enAcType & " "
             End If
-            mCurrencyCode = CStr(mCurrencyCode & "").Trim.ToUpper
             If Not (mCurrencyCode = "" Or mCurrencyCode = "ALL") Then
                 sSqlCond = sSqlCond & " and a.currencycode = '" & mCurrencyCode & "' "
             End If
@@ -278,6 +277,9 @@ Partial Public Class clsReport5
             Dim BaseDesc As String = "Consolidated Debit All(Cash/Clearing/Transfer)"
 
             sSql1.Length = 0
+            ' The account range is applied unless both ends are 0, which means all
+            ' accounts, as in the earlier filters.
+            Dim sSqlAcnoWhere As String = If(stAcno = 0 And EnAcno = 0, " where 1 = 1 ", " where m.acno between " & stAcno & " and " & EnAcno & " ")
 
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.ORACLE
@@ -300,27 +302,13 @@ Partial Public Class clsReport5
                     Else
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
                     End If
-                    ' The account range is applied unless both ends are 0, which means all
-                    ' accounts, as in the earlier filters.
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                            EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and (m.crdr in (1,4) or (m.crdr in (3,6) and m.VoucherTakenFrom = 13)) ")
                     ' Accounts with status 9 are left out unless their closing date is on or after
                     ' EnDate. Missing status counts as 0.
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.authorised = 1 and m.status = 0 and m.acno = a.acno  and m.actype = a.actype  ")
                     sSql1.Append(sSqlAc + sSqlCond)
-                    ExecuteQuery(sSql1.ToString, False, 180)
-
-                    sSql1.Length = 0
-                    sSql1.Append("Select acno ")
-                    sSql1.Append("from " + sSqlTmp)
-                    sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
-                    sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
 
                 Case Else
                     sSql1.Append(" select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
@@ -336,12 +324,7 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                        EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     ' SQL Server totals come from two parts: direct crdr 1 and 4 rows, plus the
                     ' crdr 3 and 6 rows in the union below.
@@ -365,32 +348,27 @@ Partial Public Class clsReport5
                         sSql1.Append(" inner join  customer C on c.code = a.Customernumber ")
 
                     End If
-                    If Not (stAcno = 0 And EnAcno = 0) Then
-                        sSql1.Append(" where m.acno between " & stAcno & " and " & _
-                            EnAcno & " ")
-                    Else
-                        sSql1.Append(" where 1 = 1 ")
-                    End If
+                    sSql1.Append(sSqlAcnoWhere)
                     sSql1.Append(" and m.Trndate between '" & GetDateStringForSQL(Stdate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     sSql1.Append(" and m.crdr in (3,6)" & " and m.TransactionCode <> m.branchcode " & _
                         "and m.TrnDate = m2.TrnDate and m.TDBatchNumber = m2.TDBatchNumber")
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.acno = a.acno  and m.actype = a.actype ")
                     sSql1.Append(sSqlAc + sSqlCond)
-                    ExecuteQuery(sSql1.ToString, False, 180)
-
-                    'From the temporary table take the transactions consolidated by account
-                    'and compare the amount with the input amount condition
-                    sSql1.Length = 0
-                    ' Only acno is returned; the other grouped columns just split the totals.
-                    sSql1.Append("Select acno ")
-                    sSql1.Append("from " + sSqlTmp)
-                    sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
-                    ' Both ends of the range are inclusive. For example, deposits of 600000 and
-                    ' withdrawals of 450000 give 1050000, which is listed for the range 1000000 to
-                    ' 9999999.
-                    sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
-
             End Select
+
+            ExecuteQuery(sSql1.ToString, False, 180)
+
+            'From the temporary table take the transactions consolidated by account
+            'and compare the amount with the input amount condition
+            sSql1.Length = 0
+            ' Only acno is returned; the other grouped columns just split the totals.
+            sSql1.Append("Select acno ")
+            sSql1.Append("from " + sSqlTmp)
+            sSql1.Append(" group by currencycode,trndate,acno,name,crdr,pan,ResAddress1,ResAddress2,ResAddress3 " & strTmpConsCrInt & " , openingdate")
+            ' Both ends of the range are inclusive. For example, deposits of 600000 and
+            ' withdrawals of 450000 give 1050000, which is listed for the range 1000000 to
+            ' 9999999.
+            sSql1.Append(" having sum(Deposit) + sum(WithDrawn) " & " Between " & StCurrentAmount & " And " & EnCurrentAmount)
 
             strTmpConsCr = sSql1.ToString
         Catch ex As Exception

@@ -39,19 +39,21 @@ Partial Public Class clsSociety
                        "group by Code, Purpose"
 
             ElseIf DBType = Enums.EnumClass.DataBaseTypeEnum.ORACLE Then
+                ' Calendar years from mfordate to the loan's maturity date.
+                Dim strYearsToMaturity As String = "CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT)"
                 mSQL = "  Select p.Code, Purpose, Sum(Amount1) as Amount1, Sum(Amount2) as Amount2,  "
                 mSQL = mSQL & "  Sum(Amount3) as Amount3, Sum(Amount4) as Amount4, sum(NoOfAc1) as NoOfAc1,  "
                 mSQL = mSQL & " sum(NoOfAc2) as NoOfAc2, sum(NoOfAc3) as NoOfAc3, sum(NoOfAc4) as NoOfAc4  "
                 mSQL = mSQL & " from  "
                 mSQL = mSQL & " ( select P.Code,p.descr as Purpose,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 3 then Principle else 0 end as  Amount1, "
-                mSQL = mSQL & "  case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 3 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 5 then Principle else 0 end as  Amount2, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 5 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 7 then Principle else 0 end as  Amount3, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 7 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 9 then Principle else 0 end as  Amount4, "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 3 then 1 else 0 end as  NoOFAc1,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 3 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 5 then 1 else 0 end as  NoOfAc2,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 5 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 7 then 1 else 0 end as  NoOfAc3,  "
-                mSQL = mSQL & " case when CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) > 7 and CAST(TO_CHAR(loanmaturitydate,'YYYY') AS INT)- CAST(TO_CHAR(CAST('" & GetDateStringForSQL(mfordate) & "' AS DATE),'YYYY') AS INT) <= 9 then 1 else 0 end as  NoOfAc4 "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " <= 3 then Principle else 0 end as  Amount1, "
+                mSQL = mSQL & "  case when " & strYearsToMaturity & " > 3 and " & strYearsToMaturity & " <= 5 then Principle else 0 end as  Amount2, "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " > 5 and " & strYearsToMaturity & " <= 7 then Principle else 0 end as  Amount3, "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " > 7 and " & strYearsToMaturity & " <= 9 then Principle else 0 end as  Amount4, "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " <= 3 then 1 else 0 end as  NoOFAc1,  "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " > 3 and " & strYearsToMaturity & " <= 5 then 1 else 0 end as  NoOfAc2,  "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " > 5 and " & strYearsToMaturity & " <= 7 then 1 else 0 end as  NoOfAc3,  "
+                mSQL = mSQL & " case when " & strYearsToMaturity & " > 7 and " & strYearsToMaturity & " <= 9 then 1 else 0 end as  NoOfAc4 "
                 mSQL = mSQL & " from loandetails l,accounts a,purpose p , Accountcodes ac  "
                 mSQL = mSQL & " Where a.AcNo = l.AcNo  "
                 mSQL = mSQL & " And  P.code in (" & mpurpose & ")  "
@@ -263,25 +265,21 @@ Partial Public Class clsSociety
                     End If
                 Next
             End If
-            Try
-                If mytable.Rows.Count <= 0 Then
-                    blnData = False
-                    Return Nothing
-                End If
+            If mytable.Rows.Count <= 0 Then
+                blnData = False
+                Return Nothing
+            End If
 
-                If myReport.GetReport(11019, Enums.EnumClass.RptFileTypeEnum.ReportCrystal) Then
-                    myReport.m_Report.Database.Tables(0).SetDataSource(mytable)
+            If myReport.GetReport(11019, Enums.EnumClass.RptFileTypeEnum.ReportCrystal) Then
+                myReport.m_Report.Database.Tables(0).SetDataSource(mytable)
 
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "MR No.7 : Purpose-wise Statement Showing the Progress Report under Petty Traders Loan during : :- " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy") & " "
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), TextObject).Text = "User ID  : " & mUserId & " / " & mTerminalId
-                    CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtBrName"), TextObject).Text = gStrRepHeader
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtRepTitle"), TextObject).Text = "MR No.7 : Purpose-wise Statement Showing the Progress Report under Petty Traders Loan during : :- " & mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy") & " "
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtUser"), TextObject).Text = "User ID  : " & mUserId & " / " & mTerminalId
+                CType(myReport.m_Report.ReportDefinition.ReportObjects.Item("txtBrName"), TextObject).Text = gStrRepHeader
 
-                    GetDCBPurposewiseLoanReport = myReport.m_Report
-                    blnData = True
-                End If
-            Catch ex As Exception
-                Throw
-            End Try
+                GetDCBPurposewiseLoanReport = myReport.m_Report
+                blnData = True
+            End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetDCBPurposewiseLoanReport", g_modName)
         End Try
