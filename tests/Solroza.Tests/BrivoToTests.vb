@@ -55,7 +55,7 @@ Public Class BrivoToTests
         End Using
     End Sub
 
-    Private Shared ReadOnly Site As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "002_BrivoTo"))
+    Private Shared ReadOnly Site As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "BrivoTo"))
 
     <Fact>
     Public Sub HelloWorldIsAnsweredThroughTheHost()

@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Serves the BrivoTo web service (src/AutoHighmark.asmx) on 127.0.0.1:PORT (default 8080): Mono's ASP.NET
 # host fastcgi-mono-server4 (Debian mono-fastcgi-server4) behind nginx. Build first:
-#   dotnet build 002_BrivoTo/src/BrivoTo.vbproj
+#   dotnet build BrivoTo/src/BrivoTo.vbproj
 # (xsp4, the stand-alone host, does not start on Debian's Mono 6.8.) Stops both servers on TERM or Ctrl-C.
 set -eu
 port=${1:-8080}
