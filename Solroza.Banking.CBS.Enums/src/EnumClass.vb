@@ -1332,7 +1332,7 @@ Public Class EnumClass
         btnAdd
     End Enum
 
-    ' Enums that 008 callers (files c, da..dc, issue 7) use and no file held.
+    ' Enums the data layer uses and no file held.
     Public Enum CollTrnStatus
         Postive
     End Enum
@@ -6019,7 +6019,7 @@ Public Class EnumClass
         Yes = 1
     End Enum
 
-    ' Enums that 008 callers (files dD..dL, issue 8) use and no file held. Values are set only
+    ' More enums the data layer uses and no file held. Values are set only
     ' where the calling code shows them.
 
     Public Enum BankAudit
@@ -6113,7 +6113,7 @@ Public Class EnumClass
         None = 0
     End Enum
 
-    ' Enums that 007 callers (files bs..bz, u and the rest, issue 15) use and no file held.
+    ' Enums the business layer uses and no file held.
     ' EnumDebitTo: the CreditTO codes of a standing instruction (siExecuteARS tests the same codes as numbers).
     Public Enum EnumDebitTo
         Account = 1
@@ -6306,9 +6306,9 @@ Public Class EnumClass
 
     Public Enum UserDeptWiseAuth
         EnableDeptWiseAuth = 1
-    ' Report numbers and options named by the 008 report classes (issue 11).
     End Enum
 
+    ' Report numbers and options named by the data layer's report classes.
     Public Enum EnumTrnScroll
         Transfer
         BranchWise
@@ -6732,7 +6732,7 @@ Public Class EnumClass
     End Enum
 
 
-    ' Enums that 007 callers use and no file held (wave 4, x7). Members in the order the code names them;
+    ' More enums the business layer uses and no file held. Members in the order the code names them;
     ' no values were given by the code.
 
     Public Enum AccountOperationTypes
