@@ -212,7 +212,7 @@ Partial Public Class clsFunctions
         swLibrary
         swRTI
         swMFIN
-        General ' named by bIBUserMaster (issue 14); GetEncryptionKey gives it the default key
+        General ' named by bIBUserMaster; GetEncryptionKey gives it the default key
     End Enum
     Enum EShutDownErrorBaseConstant
         eeSSDErrorBase = vbObjectError + &H628
