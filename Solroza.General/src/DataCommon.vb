@@ -1427,10 +1427,8 @@ Public Class DataCommon
     Public Shared Function GetRandomString() As String
         Dim pNum As Integer = 0
         Dim strDateTime As String = ""
-        Dim mLock As Object = mRandLock
-        SyncLock mLock
-            Dim mR As Random = mSharedRandom
-            pNum = mR.Next(1, 999999999)
+        SyncLock mRandLock
+            pNum = mSharedRandom.Next(1, 999999999)
             strDateTime = pNum.ToString + DateTime.Now.ToString("ddMMyyyyhhmmssffff")
         End SyncLock
         Return strDateTime
