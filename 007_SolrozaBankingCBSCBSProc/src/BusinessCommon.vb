@@ -622,8 +622,8 @@ Partial Public Class BusinessCommon
         End Try
     End Function
 
-    ' Plain form, as basGen.InsertThruSP: the offline row (pAuto, pTrnDate, pBranchCode) is reposted
-    ' through the record insert; the offline row itself is left as it is.
+    ' As basGen.InsertThruSP: the offline row (pAuto, pTrnDate, pBranchCode) is reposted through
+    ' the record insert; the offline row itself is left as it is.
     Public Function InsertThruSP_ARS(ByRef pDailyTrn As bDailyTransactions, ByVal pAuto As Long, ByVal pTrnDate As Date, ByVal pBranchCode As Integer) As Boolean
         Try
             Return pDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
@@ -632,7 +632,7 @@ Partial Public Class BusinessCommon
         End Try
     End Function
 
-    ' Plain form: eNodeType knows only the general node, so every account reads as general.
+    ' eNodeType knows only the general node, so every account reads as general.
     Public ReadOnly Property gNodeType(ByVal AcnoID As Double) As eNodeType
         Get
             Return eNodeType.eGeneral

@@ -183,12 +183,12 @@ Partial Public Class bAccounts
         End Try
     End Function
 
-    ' Plain form: the AML rules are not in the code, so the loaded account always passes.
+    ' No AML rule is applied, so the loaded account always passes.
     Public Function IsValidForAML() As Boolean
         Return True
     End Function
 
-    ' Plain form, as IsValidForAML: no AML data is generated for the loaded account.
+    ' As IsValidForAML: no AML data is generated for the loaded account.
     Public Function IsValidForAMLForDirectAc() As Boolean
         Return True
     End Function

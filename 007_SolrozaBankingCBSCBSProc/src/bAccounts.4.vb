@@ -368,9 +368,9 @@ NotEligibleForAOS:
         End Try
     End Function
 
-    ' Plain form, following SaveNominees: the rates set on InterestRates are saved for this
-    ' account from pStartingDate; with pUpdateAccount the account record is saved as well. pHistory
-    ' is passed as Nothing by every caller and is not used.
+    ' Like SaveNominees: the rates set on InterestRates are saved for this account from
+    ' pStartingDate; with pUpdateAccount the account record is saved as well. pHistory is passed as
+    ' Nothing by every caller and is not used.
     Function SaveInterestDetails(ByVal iMode As AcAddEditEnum, ByVal pRateType As Short, ByVal pHistory As Object, ByVal pStartingDate As Object, ByVal pWorkingDate As Object, Optional ByVal pUpdateAccount As Boolean = True) As Boolean
         Try
             With InterestRates

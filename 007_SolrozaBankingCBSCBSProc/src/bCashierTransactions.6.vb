@@ -475,7 +475,7 @@ RejectOver:
     ''' Passes one cashier transaction, the counterpart of Reject: the cashier record is marked
     ''' authorised (InsertUpdateRecord then updates the drawer) and its daily transaction is passed.
     ''' </summary>
-    ' Plain form written from its caller (bReceiptPayment.PassRejectRecord); the code tells no use of pVerifyLiquidisation.
+    ' Called by bReceiptPayment.PassRejectRecord. pVerifyLiquidisation is not used.
     Public Function Pass(ByVal iBranchId As Integer, ByVal vTrnDate As Object, ByVal lngDlyAuto As Integer, ByVal iOperator As Integer, ByVal iSpr As Integer, ByVal iAuthoNode As Short, Optional ByVal pVerifyLiquidisation As Boolean = False, Optional ByVal pIsWithToken As Boolean = False) As Boolean
         Pass = False
         blnPass = False

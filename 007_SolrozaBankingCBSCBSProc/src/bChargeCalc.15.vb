@@ -387,9 +387,9 @@ Partial Public Class bChargeCalc
             Throw LANVOVEXError(ex, "FindMinBalCharges", gModuleName)
         End Try
     End Function
-    ' Plain form, after FindMinBalCharges: the sweep charge ("A", code 172) or reverse sweep
-    ' charge ("R", code 173) of one account as on the working date. With no account given in
-    ' pSweepTo, the charge's PL account is returned there.
+    ' Like FindMinBalCharges: the sweep charge ("A", code 172) or reverse sweep charge ("R", code
+    ' 173) of one account as on the working date. With no account given in pSweepTo, the charge's PL
+    ' account is returned there.
     Public Function SweepCharges(ByVal pAcNo As Double, ByVal pSweepType As String, ByRef pSweepTo As Double) As Decimal
         Dim lChargeNo As EnumCharges.ChargesEnum
         Try

@@ -17,7 +17,7 @@ Partial Public Class bDailyTransactions
     ''' in pReason. Returns True once the authorised record and its balances are saved; otherwise
     ''' False with the reasons in ErrorStr, separated by "|".
     ''' </summary>
-    ' Plain form written from its callers, following RejectTrn: load, check, IsPassing, save as authorised.
+    ' Steps as in RejectTrn: load, check, IsPassing, save as authorised.
     Public Function PassTrn(ByVal BranchID As Integer, ByVal RecordNo As Integer, Optional ByVal AuthoId As AuthoIDEnum = 0, Optional ByRef pReason As Short = 0, Optional ByVal blnForcePass As Boolean = False) As Boolean
         Dim lngWorkingDate As Object
         Dim lAuthorisationNode As Short

@@ -138,7 +138,7 @@ Partial Public Class bDailyTransactions
     ''' when it is above 0, else by branch, alpha, number, date and remittance type. A duplicate
     ''' instrument number above 0 is stored with its alpha. False when no record is found.
     ''' </summary>
-    ' Plain form written from its callers in bRemitTransaction and bDraftLost.
+    ' Called by bRemitTransaction and bDraftLost.
     Public Function fMarkDDCanceledRevalue(ByVal pBranchId As Integer, ByVal pInstrAlpha As String, ByVal pInstrNo As Integer, ByVal pInstrDate As Object, ByVal pStatus As BCPOStatusEnum, ByVal pDupInstrNo As Integer, ByVal pDupInstrAlpha As String, ByVal pRemitType As RemittanceParam, ByVal pAuto As Integer) As Boolean
         Dim objRemit As New bTrnRemitDetails
         Dim blnFound As Boolean

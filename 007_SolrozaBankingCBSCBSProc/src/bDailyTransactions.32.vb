@@ -217,7 +217,7 @@ Partial Public Class bDailyTransactions
     ''' UpdateDelete path of InsertUpdateRecord. False with ErrorStr when it is not found or is
     ''' already authorised or rejected.
     ''' </summary>
-    ' Plain form written from its caller DeleteTransferBatch, following MarkForDeletion and RejectTrn.
+    ' Called by DeleteTransferBatch; its steps follow MarkForDeletion and RejectTrn.
     Private Function DeleteTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelSpr As Integer, ByVal pDelNode As Integer) As Boolean
         Try
             If Not GetRecord(pBranchId, pTrnDate, pRecordNo, Nothing, Nothing) Then

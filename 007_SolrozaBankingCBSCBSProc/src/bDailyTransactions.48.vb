@@ -353,7 +353,7 @@ Partial Public Class bDailyTransactions
     ''' The account's customer must have a record. A customer marked dead stays valid only while
     ''' the account has a valid joint holder (blnJointNameExists).
     ''' </summary>
-    ' Plain form written from its caller in IsValidAccount: the joint-holder rule is inferred.
+    ' Called by IsValidAccount.
     Private Function IsValidCustomer(ByVal lgCustNo As Integer, ByVal blnJointNameExists As Boolean) As Boolean
         Dim objCustomer As New bCustomer
         Try

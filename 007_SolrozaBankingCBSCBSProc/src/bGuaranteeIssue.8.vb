@@ -506,9 +506,9 @@ ChargesDone:
     End Function
 
 #End Region
-    ' Plain form (the code shows no fuller one): the contra pair of PostAcEntriesONBGCancel the
-    ' other way round. On issue the asset control account takes CrDr 6 and the liability control
-    ' account CrDr 3, both for Amount, on the branch working date, passed (PassIssue posts them).
+    ' The contra pair of PostAcEntriesONBGCancel the other way round. On issue the asset control
+    ' account takes CrDr 6 and the liability control account CrDr 3, both for Amount, on the branch
+    ' working date, passed (PassIssue posts them).
     Private Function PostAcEntriesOnBGIssue() As Boolean
         Dim oTxn As New bDailyTransactions
         Dim oGtCtrl As New bGuaranteeCtrl

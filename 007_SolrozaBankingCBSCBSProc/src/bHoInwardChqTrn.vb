@@ -337,7 +337,7 @@ Public Class bHoInwardChqTrn
                 blnSuccess = objInwChkTrn.InsertUpdateRecord(rsMain)
                 If blnSuccess AndAlso BranchCode > 0 AndAlso objBchkBookSum.GetRecord(BranchCode) Then
                     ' UpdateSummarisedPosition reads the row again and takes the books off its page count;
-                    ' the test above keeps a branch without a summary row a success, as before.
+                    ' a branch without a summary row skips it and counts as a success.
                     blnSuccess = objBchkBookSum.UpdateSummarisedPosition(BranchCode, Pages, -NoofBooks)
                 End If
             ElseIf intPassReject = EnumClass.TransactionPassRejectEnum.Pass Then

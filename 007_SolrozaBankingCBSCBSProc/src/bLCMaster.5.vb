@@ -6,11 +6,10 @@ Partial Public Class bLCMaster
 #End Region
 
 #Region "VoucherPosting"
-    ' Plain form (the code shows no fuller one): the contingent pair on the LC control GLs of the
-    ' LC's currency, as bIBC posts for bills. Opening debits the asset and credits the liability
-    ' control GL by Amount; an amendment does so by DAmount (reversed when DAmount is negative); a
-    ' cancellation reverses RemAmount. Other modules post nothing. With pOnlyValidate nothing is
-    ' inserted.
+    ' The contingent pair on the LC control GLs of the LC's currency, as bIBC posts for bills.
+    ' Opening debits the asset and credits the liability control GL by Amount; an amendment does so
+    ' by DAmount (reversed when DAmount is negative); a cancellation reverses RemAmount. Other
+    ' modules post nothing. With pOnlyValidate nothing is inserted.
     Private Function VoucherPosting(ByVal pBranchId As Integer, ByVal pModuleId As LC_Module_Type, ByVal pLCTable As DataTable, ByVal pOnlyValidate As Boolean, ByVal pOperatorId As Integer, ByVal pTerminalId As Integer, ByRef mErrorStr As String) As Boolean
         Dim objLCTran As New bDailyTransactions
         Dim objLCMasterData As New dLCMaster

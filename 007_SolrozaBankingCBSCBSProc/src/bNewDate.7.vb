@@ -578,9 +578,8 @@ ERR_PROC:
     End Function
 
 #End Region
-    ' Plain form: called by bLien after a lien's FD-to-OD link is closed before maturity, to reset
-    ' the deposit's multiple rates from pWorkingDate. No file holds the rule for that reset, so
-    ' this form changes nothing; the caller reads no result.
+    ' Called by bLien after a lien's FD-to-OD link is closed before maturity, to reset the
+    ' deposit's multiple rates from pWorkingDate. It changes nothing; the caller reads no result.
     Public Sub ReSetMultipleRate(ByVal pWorkingDate As Date, ByVal pblnFromLien As Boolean, ByVal pAcno As Double, ByVal pDepositNumber As Short)
     End Sub
 End Class

@@ -76,7 +76,7 @@ Partial Public Class bPassingLevel
     ''' limit on the credit or debit side, or its inter-branch (IB) counterpart when
     ''' IsInterBranch is set. A nature outside these gives 0.
     ''' </summary>
-    ' Plain form written from its callers (IsPassing, RejectTrn, cashier Reject).
+    ' Read by IsPassing, RejectTrn and the cashier Reject.
     Public ReadOnly Property Item(ByVal CrDr As TransactionNatureEnum, Optional ByVal IsInterBranch As Boolean = False) As Decimal
         Get
             Select Case CrDr

@@ -49,9 +49,10 @@ Public Class bSBCAintCal
             Throw LANVOVEXError(ex, "fFindSavingsTODInt", g_modName)
         End Try
     End Sub
-    ' Interest over a period given in region-calendar dates. Plain form: the region dates are turned back into English dates and the period is worked out
-    ' as fFindSavingsInt does, for pFromAcno (the one caller passes a single account, pFromAcno =
-    ' pToAcno); the account type, branch, table-name, flag and currency arguments are not needed.
+    ' Interest over a period given in region-calendar dates. The region dates are turned back into
+    ' English dates and the period is worked out as fFindSavingsInt does, for pFromAcno (the one
+    ' caller passes a single account, pFromAcno = pToAcno); the account type, branch, table-name,
+    ' flag and currency arguments are not needed.
     Public Sub FindNewSavingIntNepal(ByVal pAcType As Integer, ByVal pFromDate As String, ByVal pToDate As String, ByVal pFromBranch As Integer, ByVal pToBranch As Integer, ByVal pFromAcno As Double, ByVal pToAcno As Double, ByVal pTableName As String, ByVal pblnFlag As Boolean, ByVal pCurrencyCode As String)
         Try
             UserStartDate = RegionCalendar.GetEnglishDate(pFromDate)

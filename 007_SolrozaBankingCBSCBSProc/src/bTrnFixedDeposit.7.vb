@@ -466,7 +466,7 @@ AAA:                .BranchCode = BranchCode
         End Try
     End Function
 
-    ' Plain form: 1 when the account is of the daily-deposit (pigmy) scheme, base type 6 with scheme nature "D" as dAccountType.GetAcTypeForDailyDeposit selects it; else 0.
+    ' 1 when the account is of the daily-deposit (pigmy) scheme, base type 6 with scheme nature "D" as dAccountType.GetAcTypeForDailyDeposit selects it; else 0.
     Private Function gPigmy(ByVal pAcNo As Double) As Short
         Dim oAccount As New bAccounts
         Try

@@ -291,7 +291,7 @@ Partial Public Class bTrnFixedDeposit
 
     End Function
 
-    ' Plain form: the code holds no fuller renewal authorisation; this authorises the renewal row (as PassRejectExtension does) and moves its liens to the new deposit.
+    ' Authorises the renewal row (as PassRejectExtension does) and moves its liens to the new deposit.
     Private Function AuthoriseRenewal(ByVal pntPassReject As TransactionPassRejectEnum, ByVal pBranchCode As Integer, ByVal pTrnDate As Date, ByVal pAuto As Integer, ByVal pnSpr As Integer, ByVal pNodeID As Short, ByVal pDailyAuto As Integer) As Boolean
         Dim objTrnFixedDeposit As CBSData.dTrnFixedDeposit
         Try

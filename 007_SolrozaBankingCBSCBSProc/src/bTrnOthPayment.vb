@@ -541,13 +541,13 @@ Public Class bTrnOthPayment : Inherits BusinessCommon : Implements IDisposable
    End Sub
 
 
-   ' No file sets or names a day book account: none is configured here (plain value, 0).
+   ' No day book account is configured (0).
    Private Const gDayBookAc As Double = 0
 
    ''' <summary>
    ''' Returns 1 when pAcNo has an AccountMaster row and 0 when it has none (or pAcNo is 0).
    ''' </summary>
-   ' Plain form written from its one caller (InsertUpdateRecord), which only tests the result for > 0.
+   ' Its one caller, InsertUpdateRecord, only tests the result for > 0.
    Private Function GetAcMasAuto(ByVal pAcNo As Double) As Integer
       Try
          If pAcNo = 0 Then Return 0

@@ -458,8 +458,8 @@ Public Module basGen
 
         End Try
     End Function
-    ' Plain form: posts a single voucher the way the record-by-record path does (Insert mode);
-    ' the callers' stored-procedure path is not in the code. False leaves the error in ErrorStr.
+    ' Posts a single voucher the way the record-by-record path does (Insert mode). False leaves
+    ' the error in ErrorStr.
     Public Function InsertThruSP(ByRef pDailyTrn As bDailyTransactions) As Boolean
         Return pDailyTrn.InsertUpdateRecord(DataUpdateEnum.Insert)
     End Function

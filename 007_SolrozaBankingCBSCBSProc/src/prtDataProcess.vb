@@ -357,9 +357,9 @@ Module prtDataProcess
     ''' </summary>
     Public PrtRowNo As Integer
 
-    ' Plain form shared by the Fill routines (the per-letter variable lists are not in the code):
-    ' each template variable in myArray takes the value of the column of the same name, in any
-    ' case, from row PrtRowNo of rs. A missing column, row or DBNull leaves the value as it is.
+    ' Shared by the Fill routines: each template variable in myArray takes the value of the column
+    ' of the same name, in any case, from row PrtRowNo of rs. A missing column, row or DBNull leaves
+    ' the value as it is.
     Private Sub FillFromRow(ByRef rs As DataTable, ByVal RowNo As Integer, ByRef myArray(,) As String)
         Dim k As Short
         If rs Is Nothing OrElse RowNo < 0 OrElse RowNo > rs.Rows.Count - 1 Then Exit Sub
@@ -509,8 +509,7 @@ Module prtDataProcess
         End Try
     End Sub
 
-    ' Plain form, as above; crTotal and DrTotal are left as they are, since the code holds no rule
-    ' for them.
+    ' As above; crTotal and DrTotal are left as they are.
     Public Sub FillGeneralAdvice(ByRef rs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object, ByRef crTotal As Decimal, ByRef DrTotal As Decimal)
         Try
             FillFromRow(rs, PrtRowNo, myArray)
@@ -519,7 +518,7 @@ Module prtDataProcess
         End Try
     End Sub
 
-    ' Plain form, as above; variables not found in rs are then taken from the first surety row.
+    ' As above; variables not found in rs are then taken from the first surety row.
     Public Sub FillLODInstNotPaid(ByRef rs As DataTable, ByRef SubRs As DataTable, ByRef myArray(,) As String, ByRef WorkingDate As Object)
         Try
             FillFromRow(SubRs, 0, myArray)

@@ -304,7 +304,7 @@ Partial Public Class uCleringTransactions
         End Try
     End Function
 
-    ' Plain form: this class has no posting routine of its own, so posting runs through bClearingTransactions.PostClearing.
+    ' This class has no posting routine of its own, so posting runs through bClearingTransactions.PostClearing.
     Public Function PostClearing(ByVal BranchID As Integer, ByVal vrClgDate As Object, Optional ByRef iClgType As Object = Nothing, Optional ByRef vrlgRecNo As Object = Nothing) As Boolean
         Dim objClg As New bClearingTransactions
         objClg.OperatorID = Operator_Renamed

@@ -445,9 +445,8 @@ Partial Public Class uDailyTransactions
     End Function
 #End Region
 
-    ' Plain form written from its callers: the voucher is passed by bDailyTransactions.PassTrn,
-    ' which loads it afresh by RecordNo, with this object's authoriser, module and loan-breakup
-    ' settings. ErrorStr carries its reasons back.
+    ' The voucher is passed by bDailyTransactions.PassTrn, which loads it afresh by RecordNo, with
+    ' this object's authoriser, module and loan-breakup settings. ErrorStr carries its reasons back.
     Public Function PassTrn(ByVal BranchID As Integer, ByVal RecordNo As Integer, ByVal AuthoId As EnumClass.AuthoIDEnum, Optional ByVal blnTransaction As Boolean = False) As Boolean
         Dim objTrn As New bDailyTransactions
         Try
@@ -466,8 +465,8 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
-    ' Plain form written from its callers: the scroll's transfer batch is passed or rejected
-    ' token by token by bDailyTransactions.PassTransferBatch with this object's authoriser.
+    ' The scroll's transfer batch is passed or rejected token by token by
+    ' bDailyTransactions.PassTransferBatch with this object's authoriser.
     Public Function PassTransferBatch(ByVal OptionForAutho As EnumClass.TransactionPassRejectEnum,
                                       ByVal lgScrollId As Integer, ByVal lgBranchId As Integer,
                                       Optional ByRef RejectId As Object = Nothing) As Boolean

@@ -485,9 +485,9 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
-    ' Plain form written from its caller DeleteTransferBatch, following bDailyTransactions.DeleteTrn:
-    ' the voucher is saved as deleted and its balance effect reversed through the TransDeletion path
-    ' of InsertUpdateRecord. pForTrfdel is taken as in MarkForDeletion; the batch flag already tells it.
+    ' Called by DeleteTransferBatch; as bDailyTransactions.DeleteTrn, the voucher is saved as
+    ' deleted and its balance effect reversed through the TransDeletion path of InsertUpdateRecord.
+    ' pForTrfdel is taken as in MarkForDeletion; the batch flag already tells it.
     Private Function DeleteTrn(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelSpr As Integer, ByVal pDelNode As Integer, Optional ByVal pForTrfdel As Boolean = False) As Boolean
         Try
             If Not GetRecord(pBranchId, pTrnDate, pRecordNo, Nothing) Then

@@ -94,9 +94,9 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
-    ' Plain form written from its caller InsertUpdateRecord, following UpdateMTTT_Transactions: a new
-    ' voucher that carries pointer details (PointerTrans set) stores them with its own keys, and a
-    ' deleted voucher closes its batch's pointer entries through DeletePointerTrans.
+    ' Called by InsertUpdateRecord; as in UpdateMTTT_Transactions, a new voucher that carries
+    ' pointer details (PointerTrans set) stores them with its own keys, and a deleted voucher closes
+    ' its batch's pointer entries through DeletePointerTrans.
     Private Sub UpdatePointerTransactions(ByRef UpdateMode As DataUpdateEnum)
         Try
             If PointerTrans Is Nothing Or PostOffLine Then Exit Sub

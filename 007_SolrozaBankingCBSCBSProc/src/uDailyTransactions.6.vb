@@ -386,8 +386,8 @@ Partial Public Class uDailyTransactions
         End Try
     End Function
 
-    ' Plain form written from its caller IsValidAccount, following bDailyTransactions.IsValidCustomer:
-    ' the account's customer must have a record; no text is added here.
+    ' Called by IsValidAccount; as bDailyTransactions.IsValidCustomer, the account's customer must
+    ' have a record; no text is added here.
     Private Function IsValidCustomer(ByVal lgCustNo As Integer) As Boolean
         Dim objCustomer As New bCustomer
         Try
