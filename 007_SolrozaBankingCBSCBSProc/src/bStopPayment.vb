@@ -1502,7 +1502,7 @@ Public Class bStopPayment
 
                 With objBDailyTrn
                     .AcNo = dblAcNo
-                    .CrDr = CType(EnumClass.TransactionNatureEnum.Debit, EnumClass.TransactionNatureEnum)
+                    .CrDr = EnumClass.TransactionNatureEnum.Debit
                     .Amount = crChgAmt
 
                     .TrnType = CInt(EnumClass.Modules.ChequeBook)
@@ -1534,7 +1534,7 @@ Public Class bStopPayment
                     ' to the debit's number.
                     .TrnAuto = 0
                     .AcNo = ChgIncomeAcno
-                    .CrDr = CType(EnumClass.TransactionNatureEnum.Credit, EnumClass.TransactionNatureEnum)
+                    .CrDr = EnumClass.TransactionNatureEnum.Credit
                     .AuthorisationTime = Now
                     If iChgType = Enums.EnumCharges.ChargesEnum.chgStoppaymentIssue Then
                         .Particulars = "Stop-Pay Charges,Against Acno:" & dblAcNo & ",Against Trans#:" & lgDrNewTranNo
