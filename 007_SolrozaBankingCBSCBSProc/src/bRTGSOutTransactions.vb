@@ -1429,7 +1429,7 @@ Public Class bRTGSOutTransactions
                     ' change; Supervisor, AuthorisationNode, TrnType, CurrencyCode, CurrencyAmount
                     ' and the rest keep the values they had for the debit.
                     .AcNo = DispRTGSAcno
-                    .CrDr = 3
+                    .CrDr = TransactionNatureEnum.Credit
                     .Amount = mvarTransAmount
                     If GetBankNature = BankProcessInEnum.CBSInd2_11 Then
                         .Amount = mvarTransAmount - mvarChargesAmt
