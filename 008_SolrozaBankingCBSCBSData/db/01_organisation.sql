@@ -1,4 +1,4 @@
--- Organisation masters (J02): bank parameters, branches, calendar and holidays, cities, states,
+-- Organisation masters: bank parameters, branches, calendar and holidays, cities, states,
 -- regions, region dates, running numbers, table lists, change history, currency.
 -- Plain SQL Server DDL; columns and types as the data classes (008 d*.vb, DataCommon*.vb) and the
 -- business classes (007 b*.vb) read and write them. Batches are split on lines holding just GO.

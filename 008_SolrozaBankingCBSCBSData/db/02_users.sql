@@ -1,4 +1,4 @@
--- Users, terminals and login logs (J01). Plain SQL Server DDL; columns and types as dUsers/bUsers,
+-- Users, terminals and login logs. Plain SQL Server DDL; columns and types as dUsers/bUsers,
 -- dTerminals/bTerminals, dLogInHistory/bLoginHistory and dWorkingHoursTiming name them.
 -- Batches are split on lines holding just GO.
 

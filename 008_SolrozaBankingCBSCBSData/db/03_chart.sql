@@ -1,8 +1,8 @@
 -- Stand-in schema for SQL Server (the real server is not used): T-SQL DDL that the SQL Server stand-in
 -- (stubs/SqlServer) loads into PostgreSQL.
--- Chart of accounts (J04): GL/PL heads (GLPL) and their branch copies (BranchGLPL), day balances,
+-- Chart of accounts: GL/PL heads (GLPL) and their branch copies (BranchGLPL), day balances,
 -- account types and their branch parameters, transaction types, account codes, branch HO accounts;
--- currency and exchange rates (J03): currency history, rate imports, rate parameters, rate patterns
+-- currency and exchange rates: currency history, rate imports, rate parameters, rate patterns
 -- and their mapping (the Currency table itself is in 01_organisation.sql and needs no new column).
 -- Columns and types as the business classes (007 bGLPL, bBranchGLPL, bAccountType, bAccountTypeBr,
 -- bTransactionType, bAccountCodes, bBranchHOAccounts, bCurrency*, bMoneyExRatePattern) and their data
@@ -699,7 +699,7 @@ GO
 
 -- Starting rows: account types the code only reads (no class inserts an AccountType row).
 -- Type 1 holds the GL heads and type 2 the PL heads (account number BBBB TTT NNNNNN, BaseType 1);
--- type 10 is savings (BaseType 2) for the J04 scenario, its control head 9999001005001 (09_startdata.sql),
+-- type 10 is savings (BaseType 2) for the chart test (ChartJobTests), its control head 9999001005001 (09_startdata.sql),
 -- taking in its new-account period (the opening day) entries of up to 10 lakh each way, cash or other;
 -- GL/PL also in USD for a second currency.
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode) VALUES
@@ -1224,7 +1224,7 @@ INSERT INTO TableAndFieldNames (TableNumber, FieldNumber, FieldName, FieldType, 
   (12, 4, 'ClosingBalance', 0, 'ClosingBalance', 'Balances', 1)
 GO
 
--- Balance sheet layout (J04/J34): groups per balance sheet type (bBalanceSheetGroupMst numbers Code
+-- Balance sheet layout: groups per balance sheet type (bBalanceSheetGroupMst numbers Code
 -- max + 1), their subgroups (Auto numbered by the server; GLPL.SubGroupAuto points at it), the
 -- schedule heads, subgroup entries and final groups of the published statements.
 IF OBJECT_ID('BalanceSheetGroupMst') IS NULL

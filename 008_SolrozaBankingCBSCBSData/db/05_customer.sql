@@ -1,4 +1,4 @@
--- Customer master / CIF (J05): customers, KYC, local-language names, cell numbers and providers,
+-- Customer master / CIF: customers, KYC, local-language names, cell numbers and providers,
 -- signatures/photos and their pending changes, customer-number changes, customer types, field
 -- templates and defaults, customer documents. This is schema for the SQL Server stand-in
 -- (stubs/SqlServer), not a real SQL Server: plain SQL Server DDL, columns and types as bCustomer,

@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Accounts and account master maintenance (J06): accounts, account master, balances, joint holders,
+-- Accounts and account master maintenance: accounts, account master, balances, joint holders,
 -- nominees, signatories, introducers, freezing, liens, stop payments, statistical codes, TD links,
 -- and the limit/deposit/risk tables that loading and passing an account reads on the way.
 -- Columns and types as the business classes (007 b*.vb FillRs/FillProperties) and the data classes
@@ -514,7 +514,7 @@ CREATE TABLE OperationMode (
 )
 GO
 
--- Limits (J20). Loading any account reads them: bAccountMaster.GetRecord -> bLimitAccount.GetLimitDetailsList
+-- Limits. Loading any account reads them: bAccountMaster.GetRecord -> bLimitAccount.GetLimitDetailsList
 -- (sum of amount, drawingpower, stockvalue and the renewal dates of live limits). Key as dLimitAccount.GetRecord.
 CREATE TABLE LimitAccount (
   Branchcode int,
@@ -584,7 +584,7 @@ CREATE TABLE LimitAccount (
 )
 GO
 
--- Deposits (J16). Loading any account reads them: dAccountMaster.GetFlexiDetails sums the deposits of the
+-- Deposits. Loading any account reads them: dAccountMaster.GetFlexiDetails sums the deposits of the
 -- linked TD account. Key as dDepositmaster (where Acno = n and DepositNumber = d).
 CREATE TABLE DepositMaster (
   BranchCode int,
@@ -713,7 +713,7 @@ CREATE TABLE DepositMaster (
 )
 GO
 
--- Frozen parts of a limit (J20), subtracted from drawing power in GetLimitDetailsList (dFrozenLimit: where auto = n).
+-- Frozen parts of a limit, subtracted from drawing power in GetLimitDetailsList (dFrozenLimit: where auto = n).
 CREATE TABLE FrozenLimit (
   BranchCode int,
   Acno numeric(18,0),
@@ -732,7 +732,7 @@ CREATE TABLE FrozenLimit (
 )
 GO
 
--- Insurance on securities (J20), summed in GetLimitDetailsList (dInsuranceMaster: acno, limitno, securitysrno).
+-- Insurance on securities, summed in GetLimitDetailsList (dInsuranceMaster: acno, limitno, securitysrno).
 CREATE TABLE InsuranceMaster (
   BranchCode int,
   Acno numeric(18,0) NOT NULL,
@@ -778,7 +778,7 @@ CREATE TABLE RiskCategoryParameters (
 )
 GO
 
--- Outward RTGS/NEFT (J14), as far as loading an account reads it: unauthorised outward amounts
+-- Outward RTGS/NEFT, as far as loading an account reads it: unauthorised outward amounts
 -- count in the shadow debit (dAccountMaster.GetShadowBalances).
 CREATE TABLE RTGSOutTransactions (
   Auto int NOT NULL,

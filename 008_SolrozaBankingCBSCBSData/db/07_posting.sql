@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Voucher posting and authorisation (J07): daily vouchers, cashier entries, pointer (remittance)
+-- Voucher posting and authorisation: daily vouchers, cashier entries, pointer (remittance)
 -- entries, the pass-book queue, paid cheques and cheque books as posting reads them, passing levels,
 -- and the MonthlyTransactions / MonthlyTrnView views the month-end code alters.
 -- The posting procedures the code creates (vstlProc_DailyTransInsert, lanvovexProc_DailyTransInsertNew,
@@ -231,7 +231,7 @@ CREATE TABLE ChequePaid (
 )
 GO
 
--- Cheque books (J10), as posting reads them: IsPassing lists the valid books of a debited account and
+-- Cheque books, as posting reads them: IsPassing lists the valid books of a debited account and
 -- vstlProc_DailyTransInsert marks the paid leaf in PaidInd (one character per leaf).
 CREATE TABLE ChequeBook (
   BranchCode int,

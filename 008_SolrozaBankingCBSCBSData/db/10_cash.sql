@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Cash counter (J08): the cashier's drawer per branch, teller and currency (balances, note and coin
+-- Cash counter: the cashier's drawer per branch, teller and currency (balances, note and coin
 -- counts of the day and of the previous day). CashierAccounts is in 02_users.sql and
 -- CashierTransactions in 07_posting.sql. Batches are split on lines holding just GO.
 
@@ -81,7 +81,7 @@ CREATE TABLE TokenMaster (
 )
 GO
 
--- Currency conversions at the counter (J03, bTrnCurrencyConversion / dTrnCurrencyConversion): filled by
+-- Currency conversions at the counter (bTrnCurrencyConversion / dTrnCurrencyConversion): filled by
 -- the teller's receipt of foreign cash (cashier option 14, ReceiptCashierAuto) and settled by the payment
 -- in the other currency (option 15, PaymentDone, PaymentCashierAuto); Auto is numbered per branch.
 CREATE TABLE TrnCurrencyConversion (

@@ -1,4 +1,4 @@
--- Vaults (J09): vault types, vault master, vault operations, vault balances and vault transactions.
+-- Vaults: vault types, vault master, vault operations, vault balances and vault transactions.
 -- Plain SQL Server DDL; columns and types as dVaultType/bVaultType, dVaultMaster/bVaultMaster,
 -- dVaultBalances/bVaultBalances and dVaultTransactions/bVaultTransactions name them.
 -- Batches are split on lines holding just GO.

@@ -1,4 +1,4 @@
--- Cheque book stock and issue (J10). Plain SQL Server DDL; columns and types as the cheque book classes
+-- Cheque book stock and issue. Plain SQL Server DDL; columns and types as the cheque book classes
 -- (bChequeBookStockTrnHO/Br, bBranchInwardChqTrn, bCustomerInwardChqTrn, bChequeBookSummary) and their
 -- data classes name them. ChequeBook itself stands in 07_posting.sql. Batches are split on lines holding just GO.
 

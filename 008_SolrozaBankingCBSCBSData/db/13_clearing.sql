@@ -1,4 +1,4 @@
--- Clearing (J11 outward, J12 inward): clearing banks and branches per city, return reasons,
+-- Clearing, outward and inward: clearing banks and branches per city, return reasons,
 -- cheques lodged for collection with their lots, outward and inward returns, inward clearing items.
 -- Plain SQL Server DDL; columns and types as the data classes (008 dClearing*.vb, dLotMaster,
 -- dReturnReason, dInwardClearingFile, dInwardReturn, dOutwardReturn) and the business classes read

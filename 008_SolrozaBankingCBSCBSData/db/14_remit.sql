@@ -1,4 +1,4 @@
--- Remittances (J13): demand draft parameters, DD/PO stock, paid drafts. Plain SQL Server DDL; columns and
+-- Remittances: demand draft parameters, DD/PO stock, paid drafts. Plain SQL Server DDL; columns and
 -- types as the remittance classes (bRemitParameters, bRemitBrParameters, bDDPOStock, bDDPaid) and their data
 -- classes name them. TrnRemitDetails stands in 07_posting.sql. Batches are split on lines holding just GO.
 
@@ -124,7 +124,7 @@ CREATE TABLE DDPaid (
 )
 GO
 
--- Electronic payments (J14): the RTGS/NEFT parameters (one active row, Status 0; a save marks the old one 9),
+-- Electronic payments: the RTGS/NEFT parameters (one active row, Status 0; a save marks the old one 9),
 -- the bank/IFSC master and the message log, as bRTGSParameter, bRTGSBankMaster and bRTGSNEFTMsgLog name them.
 -- RTGSTime/NEFTTime hold one 'start-end' window per weekday, Sunday first, joined by ^ (bRTGSOutTransactions.IsValid).
 CREATE TABLE RTGSParameter (

@@ -1,4 +1,4 @@
--- Stand-in for SQL Server (not the real server): standing instructions and funds sweeping (J15), T-SQL as
+-- Stand-in for SQL Server (not the real server): standing instructions and funds sweeping, T-SQL as
 -- SQL Server would hold them. Columns as bStandingInstruction/bFundsSweeping FillRs name them.
 -- The day end (26_dayend.sql) reads a few columns of StandingInstruction; both create it guarded.
 IF OBJECT_ID('StandingInstruction') IS NULL

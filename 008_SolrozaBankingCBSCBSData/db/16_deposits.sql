@@ -1,4 +1,4 @@
--- Stand-in for SQL Server (not the real server): term deposit tables (J16), T-SQL as SQL Server would hold them.
+-- Stand-in for SQL Server (not the real server): term deposit tables, T-SQL as SQL Server would hold them.
 -- FD interest rate patterns. GetInterestRate reads the slabs by column position: 7 + 5*(n-1) = Dayn, then
 -- Monthn, operatorn, RegularRaten, PrematureRaten, so the column order below is the code's.
 CREATE TABLE FDInterestRate (

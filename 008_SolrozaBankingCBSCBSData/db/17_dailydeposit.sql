@@ -1,4 +1,4 @@
--- Stand-in for SQL Server (not the real server): daily deposit (pigmy) agents, collections and PPF (J17),
+-- Stand-in for SQL Server (not the real server): daily deposit (pigmy) agents, collections and PPF,
 -- T-SQL as SQL Server would hold them. Columns as bDailyAgent/bDailyDepositTransaction/bAgentAccountMapping/
 -- bPPFMaster FillRs name them.
 CREATE TABLE DailyAgent (

@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Interest (J18): the rates of an account as bRateMaster (007) enters them and dRateMaster saves them;
+-- Interest: the rates of an account as bRateMaster (007) enters them and dRateMaster saves them;
 -- the interest calculators (bSBCAintCal, bLoanIntCal through dIntCalc) read the rate in force on each day.
 -- Batches are split on lines holding just GO.
 

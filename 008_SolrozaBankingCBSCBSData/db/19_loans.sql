@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Loans (J19): loan details, repayment schedule and disbursement schedule, as bLoanDetails,
+-- Loans: loan details, repayment schedule and disbursement schedule, as bLoanDetails,
 -- bLoanRepaymentsSchedule and bDisbursementSchedule (007) fill and read them and the data classes
 -- dLoanDetails, dLoanRepaymentsSchedule and dDisbursementSchedule (008) select and save them.
 -- Batches are split on lines holding just GO.

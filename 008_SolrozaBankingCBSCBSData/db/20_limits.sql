@@ -1,6 +1,6 @@
 -- Stand-in schema for SQL Server (not the real server): T-SQL DDL loaded through the SQL Server
 -- stand-in (stubs/SqlServer) into PostgreSQL.
--- Limits, credit lines and securities (J20): the security captions, the security data of a limit and
+-- Limits, credit lines and securities: the security captions, the security data of a limit and
 -- the security master, as bLimitAccount, bSecurityMaster and bSecurityData (007) fill and read them and
 -- dSecurityData / dSecurityMaster (008) select them. LimitAccount stands in 06_accounts.sql.
 -- Batches are split on lines holding just GO.

@@ -1,4 +1,4 @@
--- NPA classification and write-off (J21): the asset classes with their overdue ranges and provision
+-- NPA classification and write-off: the asset classes with their overdue ranges and provision
 -- rates, the reasons, the classification and provision records, loan interest and write-offs.
 -- Plain SQL Server DDL; columns and types as the iNPA*/dInterestMaster/dTrnWrittenOff classes name them.
 -- Batches are split on lines holding just GO.

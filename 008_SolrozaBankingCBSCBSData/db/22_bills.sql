@@ -1,4 +1,4 @@
--- Bills, LC and guarantees (J22): the bills controls (parameters) and customers' bills limits. Plain
+-- Bills, LC and guarantees: the bills controls (parameters) and customers' bills limits. Plain
 -- SQL Server DDL; columns and types as dBillsControl, dBillsLimit and the business classes name them.
 -- Batches are split on lines holding just GO.
 

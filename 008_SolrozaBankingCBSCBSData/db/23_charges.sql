@@ -1,4 +1,4 @@
--- Charges, service tax, waivers and reversals (J23). Plain SQL Server DDL; columns and types as the
+-- Charges, service tax, waivers and reversals. Plain SQL Server DDL; columns and types as the
 -- data classes (dChargesMaster, dSTaxMaster, dSTaxPatterns, dSTaxAddOns, dChargesSubPatternSTaxMst,
 -- dChargesSubPatternSlab, dWaiveCharges, dChargesReversal) and the business classes name them.
 -- Batches are split on lines holding just GO.

@@ -1,4 +1,4 @@
--- TDS and income tax on deposit interest (J24). Plain SQL Server DDL; columns and types as the data
+-- TDS and income tax on deposit interest. Plain SQL Server DDL; columns and types as the data
 -- classes (dTDSRatePattern, dITAXPattern, dTDSExemption, dTDSMaster) and the business classes name
 -- them. Batches are split on lines holding just GO.
 
@@ -119,7 +119,7 @@ GO
 -- one bTDSExemption.IsValidForExemption looks for among a customer's accounts.
 -- Its scheme nature is fixed deposit, as bFDProvision.ApplyIntForAc looks for before applying interest;
 -- the interest run's branch totals go to its interest paid head 9999001002401 and TDS payable head
--- 9999001002402 (heads the J24 test opens).
+-- 9999001002402 (heads TdsJobTests opens).
 INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, CalculateTDS, SchemeNature, InterestPaidAccount, TDSPayableGLAccount) VALUES
   (24, 'INR', 6, 'TERM DEPOSIT (TDS)', 'TDT', 1, 'F', 9999001002401, 9999001002402)
 GO

@@ -1,5 +1,5 @@
--- Stand-in for SQL Server (not the real server): account closure, type transfer and inactive marking
--- (J25). Plain SQL Server DDL; columns as dAcClosing, dAcTypeTransfer and dInActiveAccountHistory name
+-- Stand-in for SQL Server (not the real server): account closure, type transfer and inactive marking.
+-- Plain SQL Server DDL; columns as dAcClosing, dAcTypeTransfer and dInActiveAccountHistory name
 -- them. The closing record itself (AcClosing) and the OCC/OBC columns the pending checks read are in
 -- 26_dayend.sql. Batches are split on lines holding just GO.
 

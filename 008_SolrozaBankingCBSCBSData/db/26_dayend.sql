@@ -1,4 +1,4 @@
--- Day begin, branch day end and system lock (J26): what the day-end checks and the day begin read
+-- Day begin, branch day end and system lock: what the day-end checks and the day begin read
 -- and write. Plain SQL Server DDL; columns and types as the data classes (dBranchDayEnd*.vb,
 -- dDayBegin.vb and the d-classes they call) name them. Batches are split on lines holding just GO.
 
@@ -168,7 +168,7 @@ CREATE TABLE TrnFixedDeposit (
 )
 GO
 
--- Account closing (J25): one row a closing, numbered by dAcClosing.InsertUpdateRecord (GetNextAutoNo)
+-- Account closing: one row a closing, numbered by dAcClosing.InsertUpdateRecord (GetNextAutoNo)
 -- and saved through UpdateDataTable; bAcClosing.FillRs/FillProperties name the columns.
 CREATE TABLE AcClosing (
   Auto int NOT NULL,

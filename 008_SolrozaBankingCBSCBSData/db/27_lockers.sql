@@ -1,4 +1,4 @@
--- Lockers and safe custody (J27): locker parameters, lockers and their keys, locker accounts,
+-- Lockers and safe custody: locker parameters, lockers and their keys, locker accounts,
 -- operations, operation charges, the waiting list and safe-custody receipts. Plain SQL Server DDL;
 -- columns and types as the locker classes (007 bLocker*.vb, bSafeCustody.vb) and their data classes
 -- (008 dLocker*.vb, dSafeCustody.vb) read and write them. Batches are split on lines holding just GO.

@@ -1,4 +1,4 @@
--- Cards and delivery channels (J28): debit-card requests, the card bureau's responses, the cards
+-- Cards and delivery channels: debit-card requests, the card bureau's responses, the cards
 -- issued and their account access, delivery-channel rights per account and the bank-wide (HO) rights,
 -- channel logins per customer, internet-banking users and their transaction limits. Plain SQL Server
 -- DDL; columns and types as the card and channel classes (007 bCustomerCard*.vb, bDeliveryChannelRights,

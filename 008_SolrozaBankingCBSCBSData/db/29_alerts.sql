@@ -1,4 +1,4 @@
--- Alerts, AML and suspicious customers (J29): alert types, the alert pool, the alert parameters per
+-- Alerts, AML and suspicious customers: alert types, the alert pool, the alert parameters per
 -- customer and customer type (a card's welcome message reads them), and suspicious-customer marks.
 -- Plain SQL Server DDL; columns and types as bAlertMaster/bAlerts/bSuspiciousCustomer and their data
 -- classes (dALERTMaster, dAlerts, dSuspiciousCustomer, dCustomerAlerts) name them. Batches are split

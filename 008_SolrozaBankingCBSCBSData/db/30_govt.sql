@@ -1,4 +1,4 @@
--- Government business, taxes, pensions and utility payments (J30): OLTAS heads, challans and branch
+-- Government business, taxes, pensions and utility payments: OLTAS heads, challans and branch
 -- scrolls, government heads, pension PPOs and their payments, utility payees and payments. Plain SQL
 -- Server DDL, loaded through the SQL Server stand-in (not a real server); columns as the business
 -- classes (bOLTAS*, bGovernment*, bPension*, bPPOControl, bTrnPensionPayment, bUtilityMaster, bTrnUtility)

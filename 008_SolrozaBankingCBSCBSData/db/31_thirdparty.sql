@@ -1,4 +1,4 @@
--- Third-party products (J31): insurance types and premium requests, mutual-fund and bullion
+-- Third-party products: insurance types and premium requests, mutual-fund and bullion
 -- transactions, bullion rates and commemorative coins. Plain SQL Server DDL, loaded through the SQL
 -- Server stand-in (not a real server); columns as bInsuranceType, bInsurancePremiumRequest,
 -- bMutualFundTrans, bBullionTrans, bBullionRates and bCommemoRativeMst fill them.

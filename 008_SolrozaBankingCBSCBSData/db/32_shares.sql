@@ -1,4 +1,4 @@
--- Share capital and membership (J32): member control parameters, the share-capital shortfall slabs and
+-- Share capital and membership: member control parameters, the share-capital shortfall slabs and
 -- the shares held against a limit. Plain SQL Server DDL, loaded through the SQL Server stand-in (not a
 -- real server); columns as bMemberControl, bShareCapitalShortFall and bCustoemerSharesDetails fill them.
 

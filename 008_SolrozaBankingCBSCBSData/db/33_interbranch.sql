@@ -1,4 +1,4 @@
--- Inter-branch and HO reconciliation (J33): GL transfers between branches and IBIT entries with their
+-- Inter-branch and HO reconciliation: GL transfers between branches and IBIT entries with their
 -- items. Plain SQL Server DDL, loaded through the SQL Server stand-in (not a real server); columns as
 -- bInterBranchGLPLTransfer, bIBITTransactions and bIBITITEM fill them.
 

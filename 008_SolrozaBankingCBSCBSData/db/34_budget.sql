@@ -1,4 +1,4 @@
--- Budget, KPI (J34), CMS collections (J36) and passbook printing (J35): the masters these jobs keep.
+-- Budget, KPI, CMS collections and passbook printing: the masters these jobs keep.
 -- Plain SQL Server DDL (this file is loaded through the SQL Server stand-in, not a real server);
 -- columns and types as the business classes (007 b*.vb) and data classes (008 d*.vb) name them.
 -- A primary key on every table that DataCommon.UpdateDataTable saves; IDENTITY where FillRs never
@@ -222,7 +222,7 @@ CREATE TABLE TrnSpl (
 )
 GO
 
--- ALM (J34: bALM / dALM): a report master numbered max + 1, its mapping lines (EntryFlag 3 = from the
+-- ALM (bALM / dALM): a report master numbered max + 1, its mapping lines (EntryFlag 3 = from the
 -- accounts' balances, 2 = formula; BaseType 6/5/4/7 = deposits/loans/CC-OD/bills, else an AcNo range
 -- "from:to;"), with the bucket percentages; AlmReport = the buckets the code works out (in lakhs).
 CREATE TABLE AlmRepMaster (ALMRepNo int NOT NULL PRIMARY KEY, RepName varchar(60), Title varchar(100))

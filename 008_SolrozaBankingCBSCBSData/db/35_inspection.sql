@@ -1,4 +1,4 @@
--- Inspections and audits of advance accounts (J35: bInspectionTransaction / dInspectionTransaction),
+-- Inspections and audits of advance accounts (bInspectionTransaction / dInspectionTransaction),
 -- numbered by the server; Authorised 1 once passed or rejected, StatusInd 9 rejected, Status 2 negative.
 CREATE TABLE InspectionTransaction (
   Auto int IDENTITY(1,1) NOT NULL PRIMARY KEY,
@@ -10,7 +10,7 @@ CREATE TABLE InspectionTransaction (
 )
 GO
 
--- Customer requests (J35: bRequestQueue / dRequestQueue), Code numbered by the data layer (max + 1);
+-- Customer requests (bRequestQueue / dRequestQueue), Code numbered by the data layer (max + 1);
 -- a request is pending while DelDate is null.
 CREATE TABLE RequestQueue (
   Code int NOT NULL PRIMARY KEY, BranchCode int, CustID int, Acno numeric(18,0), ChannelID smallint, RequestID smallint,

@@ -1,4 +1,4 @@
--- Stand-in schema for the SQL Server stand-in (not the real server): staff salary batches (J36: bStaffSalary /
+-- Stand-in schema for the SQL Server stand-in (not the real server): staff salary batches (bStaffSalary /
 -- dStaffSalary), one row per credit of a salary file, numbered by the server; Authorised/Status 1 once
 -- passed, Status 9 rejected. AccCheck maps an old account number to its new one (GetNewAcNo).
 CREATE TABLE StaffSalary (
@@ -11,7 +11,7 @@ CREATE TABLE StaffSalary (
 GO
 IF OBJECT_ID('AccCheck') IS NULL CREATE TABLE AccCheck (OriginalAccNo varchar(30) NOT NULL PRIMARY KEY, NewAccNo varchar(30))
 GO
--- The entries of a CMS daily collection batch (J36: bCMSCollectionTrans / dCMSCollectionTrans), one per
+-- The entries of a CMS daily collection batch (bCMSCollectionTrans / dCMSCollectionTrans), one per
 -- cash, clearing, transfer or OCC voucher of the batch (TrnType 1, 2, 3, 9); dCMSCollectionTrans numbers
 -- Auto. Authorised 1 once the batch is passed (Status 9 rejected); DailyAuto is the posted voucher.
 CREATE TABLE CMSCollectionTrans (
