@@ -136,7 +136,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
 
         Dim objBbankNo As Long
         Dim objBbankBranchNo As Long
-        Dim objDORROVANNo As Long
+        Dim objBGLNo As Long
         Dim objBSubGLNo As Long
 
         Dim objCbankNo As Long
@@ -166,13 +166,13 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
                 ' each leg become that leg's two HO account numbers and two contra numbers in
                 ' NoCommit. Left at zero, they make an other-branch leg fail with a "not set"
                 ' message.
-                objHO.GetBranchHOAccountsForInterBranch(1, pobjDBDr.BranchCode, pDrAcBranch, pobjDBDr.CurrencyCode, objBbankNo, objBbankBranchNo, objDORROVANNo, objBSubGLNo, intDrHoBrCode)
+                objHO.GetBranchHOAccountsForInterBranch(1, pobjDBDr.BranchCode, pDrAcBranch, pobjDBDr.CurrencyCode, objBbankNo, objBbankBranchNo, objBGLNo, objBSubGLNo, intDrHoBrCode)
 
                 objHO.GetBranchHOAccountsForInterBranch(1, pobjDBCr.BranchCode, pCrAcBranch, pobjDBCr.CurrencyCode, objCbankNo, objCbankBranchNo, objCGLNo, objCSubGLNo, intCrHoBrCode)
 
             Else
 
-                objHO.GetBranchHOAccountsForInterBranch(1, pobjDBDr.BranchCode, pDrAcBranch, pobjDBDr.CurrencyCode, objBbankNo, objBbankBranchNo, objDORROVANNo, objBSubGLNo, intDrHoBrCode)
+                objHO.GetBranchHOAccountsForInterBranch(1, pobjDBDr.BranchCode, pDrAcBranch, pobjDBDr.CurrencyCode, objBbankNo, objBbankBranchNo, objBGLNo, objBSubGLNo, intDrHoBrCode)
 
                 objHO.GetBranchHOAccountsForInterBranch(1, pobjDBCr.BranchCode, pCrAcBranch, pobjDBCr.CurrencyCode, objCbankNo, objCbankBranchNo, objCGLNo, objCSubGLNo, intCrHoBrCode)
 
@@ -207,7 +207,7 @@ Public Class dInterBranchGLPLTransfer : Inherits DataCommon
             ' transaction is not committed, and Finally closes the connection.
             If Not Proc_InsertTrans_SP_NoCommit(pobjDBDr, cnSP, trn,
                                                  pDrAcBranch, objBbankNo, objBbankBranchNo,
-                                                objDORROVANNo, objBSubGLNo, intDrHoBrCode,
+                                                objBGLNo, objBSubGLNo, intDrHoBrCode,
                                                 blnIsTrnBrDrHOBranch, blnIsDrAcnoofHOBranch) Then
                 Exit Function
             End If
