@@ -518,7 +518,7 @@ Public Class bPrtDetails
         Dim mIbc As Short
         Dim mOcc As Short
         Dim mIcc As Short
-        Dim mDorrovan As Short
+        Dim mBGLC As Short
         Dim mAStart As Decimal
         Dim mAEnd As Decimal
         Dim mRem As String
@@ -562,7 +562,7 @@ Public Class bPrtDetails
                 mIbc = CType(IIf(IsDBNull(rsMain.Rows(0)("Ibc")), 0, rsMain.Rows(0)("Ibc")), Short)
                 mOcc = CType(IIf(IsDBNull(rsMain.Rows(0)("Occ")), 0, rsMain.Rows(0)("Occ")), Short)
                 mIcc = CType(IIf(IsDBNull(rsMain.Rows(0)("Icc")), 0, rsMain.Rows(0)("Icc")), Short)
-                mDorrovan = CType(IIf(IsDBNull(rsMain.Rows(0)("BGLC")), 0, rsMain.Rows(0)("BGLC")), Short)
+                mBGLC = CType(IIf(IsDBNull(rsMain.Rows(0)("BGLC")), 0, rsMain.Rows(0)("BGLC")), Short)
                 mAStart = CType(IIf(IsDBNull(rsMain.Rows(0)("AmountStartRange")), 0, rsMain.Rows(0)("AmountStartRange")), Decimal)
                 mAEnd = CType(IIf(IsDBNull(rsMain.Rows(0)("AmountEndRange")), 0, rsMain.Rows(0)("AmountEndRange")), Decimal)
                 mRem = CType(IIf(IsDBNull(rsMain.Rows(0)("Remark")), "", rsMain.Rows(0)("Remark")), String)
@@ -741,10 +741,10 @@ Public Class bPrtDetails
                         0, 0, DtTime, Me.Operator_Renamed, 0, 0, 0, DBNull.Value, mvarCode, 0, Val(CStr(mUser)))
                 End If
 
-                If mDorrovan <> Me.BGLC Then
+                If mBGLC <> Me.BGLC Then
                     NeedToUpdate = True
                     bClass.AddChanges(mModuleID, mAuto, "PRTDetails", _
-                        "BGLC", CStr(mDorrovan), "Old BGLC: " & CStr(mDorrovan), _
+                        "BGLC", CStr(mBGLC), "Old BGLC: " & CStr(mBGLC), _
                         CStr(Me.BGLC), "New BGLC: " & CStr(Me.BGLC), _
                         0, 0, DtTime, Me.Operator_Renamed, 0, 0, 0, DBNull.Value, mvarCode, 0, Val(CStr(mUser)))
                 End If
