@@ -428,28 +428,28 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
             'Included conversion process here only instead at multiple places if object is passed during call of this function
             If pConsolidated = True And Not Trim(pConsoleCurrency) = "" Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    Dim strCondukr As String = ""
+                    Dim strRateDateCond As String = ""
                     Dim strCurr As String = "currency"
                     strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
                     ' Off the working date, rates come from currencyhistory for pDate instead
                     ' of the current currency table.
                     If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCurr = "currencyhistory"
-                        strCondukr = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
+                        strRateDateCond = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal  "
                     End If
                     ' The WHERE ... IN restricts the update to rows whose account currency has
                     ' a rate. Without it, the correlated subquery would set unmatched rows to
                     ' NULL. Each amount is rounded to 4 decimals at each of the two steps.
                     strConSelectSql = "update " & strTableName & " t set (rbal,pclg,opbal)=(select round(t.rbal * c.notrate,4), round(t.pclg * c.notrate,4), round(t.opbal * c.notrate,4) from " & _
-                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c  where t.acno = a.acno and a.currencycode = c.code) where t.acno in (select t.acno from " & _
-                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
+                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strRateDateCond & ") c  where t.acno = a.acno and a.currencycode = c.code) where t.acno in (select t.acno from " & _
+                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strRateDateCond & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     Call ExecuteQuery(strConSelectSql, False, 180)
-                    strCondukr = ""
+                    strRateDateCond = ""
                     If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
-                        strCondukr = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
+                        strRateDateCond = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
-                    strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4)"
+                    strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4)"
                     Call ExecuteQuery(strConSelectSql, False, 180)
 
                 Else
@@ -481,23 +481,23 @@ Optional ByVal shBrColsolidated As Short = 2) As DataTable
             'Included conversion process here only instead at multiple places if object is passed during call of this function
             If pConsolidated = False And Not Trim(pConsoleCurrency) = "" Then
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                    Dim strCondukr As String = ""
+                    Dim strRateDateCond As String = ""
                     Dim strCurr As String = "currency"
                     strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from Currency where Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
                     If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
                         strCurr = "currencyhistory"
-                        strCondukr = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
+                        strRateDateCond = " where applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                         strRbal = "Cast(" & GetIsNullForSQL() & "(bg.closingbalance * (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code=a.currencycode) /  (select " & GetIsNullForSQL() & "(notrate,1) from currencyhistory where applcableratedate='" & GetDateStringForSQL(pDate, False) & "' And Code='" & pConsoleCurrency & "'),0) as Numeric(19,4)) as rbal "
                     End If
                     strConSelectSql = "update " & strTableName & " t set (rbal,pclg,opbal)=(select round(t.rbal * c.notrate,4), round(t.pclg * c.notrate,4), round(t.opbal * c.notrate,4) from " & _
-                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c  where t.acno = a.acno and a.currencycode = c.code) where t.acno in (select t.acno from " & _
-                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strCondukr & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
+                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strRateDateCond & ") c  where t.acno = a.acno and a.currencycode = c.code) where t.acno in (select t.acno from " & _
+                             " accounts a, (select code,nvl(notrate,0) as notrate from " & strCurr & strRateDateCond & ") c , " & strTableName & " t where t.acno = a.acno and a.currencycode = c.code) "
                     Call ExecuteQuery(strConSelectSql, False, 180)
-                    strCondukr = ""
+                    strRateDateCond = ""
                     If IsDBNull(vNewTrialBalDate) OrElse pDate <> CDate(vNewTrialBalDate) Then
-                        strCondukr = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
+                        strRateDateCond = " and applcableratedate='" & GetDateStringForSQL(pDate, False) & "'"
                     End If
-                    strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strCondukr & "),4)"
+                    strConSelectSql = "update " & strTableName & " set rbal = round(rbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4), pclg = round(pclg / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4), opbal = round(opbal / (select NVL(notrate,1) from " & strCurr & " where UPPER(code) = '" & pConsoleCurrency.ToUpper & "'" & strRateDateCond & "),4)"
                     Call ExecuteQuery(strConSelectSql, False, 180)
                 Else
                     Dim lngCcy As Long = 0
