@@ -5,8 +5,8 @@ Partial Public Class ClsReport1
     Inherits clsCommon
 
     Private Function FillSecRegRs(ByVal rsSecurityReg As DataTable, ByRef rsset As DataTable) As Boolean
-        Dim datakisang As DataTable
-        datakisang = New DataTable
+        Dim dtLimitAccount As DataTable
+        dtLimitAccount = New DataTable
         Dim acno As Double
         Dim abal As Double, lim As Double
         Dim Mismatch As Object
@@ -33,7 +33,7 @@ Partial Public Class ClsReport1
                 acno = rsSecurityReg.Rows(0)("acno")
                 ' The number of limitaccount rows for the account decides which nature-0 rows
                 ' are written.
-                datakisang = OpenDataTable(dbHelper.GetSelectQuery("limitaccount") & " where acno=" & acno, "", True)
+                dtLimitAccount = OpenDataTable(dbHelper.GetSelectQuery("limitaccount") & " where acno=" & acno, "", True)
                 ' Only nature-0 securities supply the sanctioned limit, and otherwise lim
                 ' stays 0.
                 If rsSecurityReg.Rows(0)("SecurityNature") = 0 Then
@@ -52,7 +52,7 @@ Partial Public Class ClsReport1
                     ' first-row-only values are written again for the new account.
                     If acno <> rsSecurityReg.Rows(0)("acno") Then
                         acno = rsSecurityReg.Rows(0)("acno")
-                        datakisang = OpenDataTable(dbHelper.GetSelectQuery("limitaccount") & " where acno=" & record("acno"), "", True)
+                        dtLimitAccount = OpenDataTable(dbHelper.GetSelectQuery("limitaccount") & " where acno=" & record("acno"), "", True)
                         b = True
                         G = True
                         c = True
@@ -74,11 +74,11 @@ Partial Public Class ClsReport1
                     With rsset
                         ' A row is written when its SecurityNature is non-zero, or when it is
                         ' nature 0 and the account has exactly one limitaccount row.
-                        If (datakisang.Rows.Count = 1 And record("SecurityNature") = 0) Or record("SecurityNature") <> 0 Then
+                        If (dtLimitAccount.Rows.Count = 1 And record("SecurityNature") = 0) Or record("SecurityNature") <> 0 Then
                             ' Adding a row here raises the count tested below, so a nature-0
                             ' row that passed with exactly one limit row reaches that test
                             ' with two and takes SumLimit from lim.
-                            datakisang.Rows.Add()
+                            dtLimitAccount.Rows.Add()
                             .Rows(0)("acno") = record("acno")
                             .Rows(0)("Name") = record("Name")
                             .Rows(0)("SecurityNature") = record("SecurityNature")
@@ -87,7 +87,7 @@ Partial Public Class ClsReport1
                             .Rows(0)("AlphaCode") = record("AlphaCode")
                             .Rows(0)("dp") = record("dp")
                             .Rows(0)("LimitDate") = record("SanctionDate")
-                            If record("SecurityNature") = 0 And datakisang.Rows.Count <> 1 Then
+                            If record("SecurityNature") = 0 And dtLimitAccount.Rows.Count <> 1 Then
                                 .Rows(0)("SumLimit") = lim
                             Else
                                 ' G is true only for the first written row of an account. A
