@@ -16,11 +16,11 @@ Public Class bAltFriday
     ''' </summary>
     Public Function FillFridayDateGrid(Optional ByVal BaseDate As Object = Nothing) As DataTable
         Try
-            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
+            Dim objAltFriday As New Solroza.Banking.CBS.CBSData.dAltFriday
             If IsNothing(BaseDate) Then
-                Return dasalt.FillFridayDateGrid()
+                Return objAltFriday.FillFridayDateGrid()
             Else
-                Return dasalt.FillFridayDateGrid(BaseDate)
+                Return objAltFriday.FillFridayDateGrid(BaseDate)
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "FillFridayDateGrid", gModuleName)
@@ -33,8 +33,8 @@ Public Class bAltFriday
     ''' </summary>
     Public Function InsertUpdateData(ByVal nBASEDate As Integer, ByVal nFromDate As Integer, ByVal nToDate As Integer, ByVal nAmount As Double) As Boolean
         Try
-            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
-            Return dasalt.InsertUpdateData(nBASEDate, nFromDate, nToDate, nAmount)
+            Dim objAltFriday As New Solroza.Banking.CBS.CBSData.dAltFriday
+            Return objAltFriday.InsertUpdateData(nBASEDate, nFromDate, nToDate, nAmount)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateData", gModuleName)
         End Try
@@ -45,8 +45,8 @@ Public Class bAltFriday
     ''' </summary>
     Public Function DeleteBaseFriday(ByVal mP1 As Object) As Boolean
         Try
-            Dim dasalt As New Solroza.Banking.CBS.CBSData.dAltFriday
-            Return dasalt.DeleteBaseFriday(mP1)
+            Dim objAltFriday As New Solroza.Banking.CBS.CBSData.dAltFriday
+            Return objAltFriday.DeleteBaseFriday(mP1)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "DeleteBaseFriday", gModuleName)
         End Try
