@@ -270,8 +270,8 @@ Partial Public Class clsReport5
                         ' name gets no padding. For
                         ' example, a 30-character name gives mStrLen 45, so 12 spaces follow and
                         ' the currency code starts at column 57.
-                        mStrLen = Len(If(IsDBNull(dr.Item(1)), "", Trim(dr.Item(1)))) + 15 ' CBS-113 - Length Varied from 55 to 57
-                        StrHead = Trim(IIf(IsDBNull(dr.Item(1)), "", dr.Item(1))) & New String(" ", Math.Max(0, 57 - mStrLen)) & dr.Item("currencycode") ' CBS-113 - Length Varied from 55 to 57
+                        mStrLen = Len(If(IsDBNull(dr.Item(1)), "", Trim(dr.Item(1)))) + 15
+                        StrHead = Trim(IIf(IsDBNull(dr.Item(1)), "", dr.Item(1))) & New String(" ", Math.Max(0, 57 - mStrLen)) & dr.Item("currencycode")
                         StrHead = StrHead & "               " & dr.Item(2) & New String(" ", 5)
                         ' Two decimals always, with at least one integer digit. For example, 0.5
                         ' becomes "0.50".
@@ -281,7 +281,7 @@ Partial Public Class clsReport5
                             ' Account-wise lines keep only the first 5 characters of column 1,
                             ' padded with spaces when shorter. Column 2 sits in brackets padded to
                             ' 44 columns, and the count in column 3 is right-aligned in 6.
-                            StrHead = Left(Trim(dr.Item(1) & "") & "   ", 5) & "(" & Trim(dr.Item(2)) & ")" & Space(Math.Max(0, 44 - Len(Trim(dr.Item(2))))) ' CBS-113 - Length Varied from 41 to 44
+                            StrHead = Left(Trim(dr.Item(1) & "") & "   ", 5) & "(" & Trim(dr.Item(2)) & ")" & Space(Math.Max(0, 44 - Len(Trim(dr.Item(2)))))
                             StrHead = StrHead & Space(6 - Len(dr.Item(3))) & dr.Item(3)
                         ElseIf i = 2 Then
                             mStrLen = Len(Trim(dr.Item(1) & "")) + 15
