@@ -96,7 +96,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             drMst.Item("EntryDate") = pEntryDate
             drMst.Item("NodeID") = pEntryNode
             drMst.Item("UserId") = pOpr
-            drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.Welcome_Message, Enums.EnumClass.AlertType)
+            drMst.Item("AlertType") = Enums.EnumClass.AlertType.Welcome_Message
             If Val(dtCustMst.Rows(0).Item("EmailAlert1").ToString) = 1 Then
                 drMst.Item("Email") = dtCustMst.Rows(0).Item("EmailID")
                 drMst.Item("EmailAlert") = 1
@@ -234,7 +234,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
                 drMst.Item("EntryDate") = dWorkingDate
                 drMst.Item("NodeID") = pNode
                 drMst.Item("UserID") = pOpr
-                drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.ATM_Welcome_Message, Enums.EnumClass.AlertType)
+                drMst.Item("AlertType") = Enums.EnumClass.AlertType.ATM_Welcome_Message
                 If Val(dtCustMst.Rows(i).Item("EmailAlert1").ToString) = 1 Then
                     drMst.Item("Email") = dtCustMst.Rows(i).Item("EmailID")
                     drMst.Item("EmailAlert") = 1
@@ -333,7 +333,7 @@ Partial Public Class dCustomerAlerts : Inherits DataCommon
             drMst.Item("EntryDate") = dWorkingDate
             drMst.Item("NodeID") = pNode
             drMst.Item("UserID") = pOpr
-            drMst.Item("AlertType") = CType(Enums.EnumClass.AlertType.Email_Alert_Activation, Enums.EnumClass.AlertType)
+            drMst.Item("AlertType") = Enums.EnumClass.AlertType.Email_Alert_Activation
             drMst.Item("Email") = dtCustMst.Rows(0).Item("EmailID")
             drMst.Item("EmailAlert") = 1
             drMst.Item("EmailSubject") = "Email Alert Activation " & mvarBankShortName
