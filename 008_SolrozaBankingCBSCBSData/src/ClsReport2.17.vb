@@ -228,7 +228,7 @@ NxtLooP:
 
                     ' The date is wrapped in double quotes so the formula sees a string
                     ' literal. The text follows the current culture's date format.
-                    lrsCall.m_Report.DataDefinition.FormulaFields("lastdt").Text = Chr(34) & CDate(EndDate) & Chr(34)
+                    lrsCall.m_Report.DataDefinition.FormulaFields("lastdt").Text = Chr(34) & EndDate & Chr(34)
                     lrsCall.m_Report.Subreports.Item("rptInspectionSummery").Database.Tables(0).SetDataSource(lRdoCustomer)
                     CType(lrsCall.m_Report.Subreports.Item("rptInspectionSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtbankname"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = gStrRepHeader
                     CType(lrsCall.m_Report.Subreports.Item("rptInspectionSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Inspection Due Wise Report As On Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "  "
@@ -237,7 +237,7 @@ NxtLooP:
                     CType(lrsCall.m_Report.Subreports.Item("rptInspectionSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtacno"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "A/c No Between " & mStartAcNo & " To " & mEndAcNo
                     ' The formula here is named "Lastdt", while the main report's formula is
                     ' "lastdt".
-                    lrsCall.m_Report.Subreports.Item("rptInspectionSummery").DataDefinition.FormulaFields("Lastdt").Text = Chr(34) & CDate(EndDate) & Chr(34)
+                    lrsCall.m_Report.Subreports.Item("rptInspectionSummery").DataDefinition.FormulaFields("Lastdt").Text = Chr(34) & EndDate & Chr(34)
 
 
                     lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").Database.Tables(0).SetDataSource(lRdoCustomer)
@@ -245,7 +245,7 @@ NxtLooP:
                     CType(lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtDate"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "Inspection Due Wise Report As On Date : " & mWorkingDate.ToString("dd/MM/yyyy") & "  "
                     CType(lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtuser"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "User ID          : " & userid & " / " & terminalid
                     CType(lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").ReportDefinition.Areas("ReportHeaderArea1").Sections(0).ReportObjects("txtSysDateTime"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = "System Date-Time : " & Today.ToString("dd/MM/yyyy") & "  " & TimeOfDay.ToString("HH:mm")
-                    lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").DataDefinition.FormulaFields("Lastdt").Text = Chr(34) & CDate(EndDate) & Chr(34)
+                    lrsCall.m_Report.OpenSubreport("rptInspectionClubSummery").DataDefinition.FormulaFields("Lastdt").Text = Chr(34) & EndDate & Chr(34)
                     ' section2 is shown only when exactly one row was collected. Otherwise it
                     ' keeps the template's own suppression setting.
                     If lRdoCustomer.Rows.Count = 1 Then
