@@ -235,7 +235,7 @@ Partial Public Class dDCBTdStatement
                     'To fetch opening balance for the selected period
                     strWhere = "Select Isnull(ClosingBalance,0) as OpeningBalance From Balances " _
                                     & "Where trnDate = '" & DateAdd(DateInterval.Day, -1, _
-                                    CType(mFromDate, DateTime)).ToString(SQLDATEFORMAT(False)) & "' and Acno=" _
+                                    mFromDate).ToString(SQLDATEFORMAT(False)) & "' and Acno=" _
                                     & CStr(lngAccNo)
                     ' The opening balance is the closing balance recorded for the day before the
                     ' period starts. For example, a period starting 1 April reads the balance row
