@@ -578,8 +578,8 @@ Public Class dTrnRemitDetails
 
     End Function
 
-    ' Plain form: no file tells how the AUCB ASCII list differs, so it returns the issue-register
-    ' list of GetListForDDIssueRegisterPrinting; mWorkingDate is taken but not used (guessed).
+    ' Returns the issue-register list of GetListForDDIssueRegisterPrinting; how the AUCB ASCII
+    ' list differs from it is not known. mWorkingDate is not used.
     Public Function GetListForDDAsciiAUCB(ByVal mFormtype As GenerateAsciiFile, ByVal iBranchId As Integer, ByVal dblDDAcNo As Double, ByVal SUBTRCODE As String, ByRef AdviceType As BCPOStatusEnum, ByVal vStartDate As Object, _
             ByVal vEndDate As Object, ByRef BankSelection As BankSelectionEnum, ByVal lngRemBranchCode As Integer, ByVal mWorkingDate As Object) As DataTable
         Try
