@@ -699,7 +699,7 @@ Partial Public Class ClsReport2
                         CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("JointName"), TextObject).Text = strJointName
 
                         Try
-                            If strJointName.ToString.Trim <> "" Then
+                            If strJointName.Trim <> "" Then
                                 objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("JointName").ObjectFormat.EnableSuppress = False
                                 objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("lbljointName").ObjectFormat.EnableSuppress = False
                                 objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text9").ObjectFormat.EnableSuppress = False
@@ -712,7 +712,7 @@ Partial Public Class ClsReport2
                             If strJointName.Trim = "" AndAlso ((System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "MIDATO" Or (System.Configuration.ConfigurationManager.AppSettings("BankShortName") & "").ToUpper = "DORSAFEN") Then
                                 CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("JointName"), TextObject).Text = strJointSign
                                 CType(objReport.m_Report.ReportDefinition.Sections(1).ReportObjects("lbljointName"), TextObject).Text = "Signatories"
-                                If strJointSign.ToString.Trim <> "" Then
+                                If strJointSign.Trim <> "" Then
                                     objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("JointName").ObjectFormat.EnableSuppress = False
                                     objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("lbljointName").ObjectFormat.EnableSuppress = False
                                     objReport.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text9").ObjectFormat.EnableSuppress = False

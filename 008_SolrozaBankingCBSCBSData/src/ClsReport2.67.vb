@@ -534,7 +534,7 @@ Partial Public Class ClsReport2
                         CType(m_cr.m_Report.ReportDefinition.Sections(1).ReportObjects("JointName"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = strJointName
                         Try
 
-                            If strJointName.ToString.Trim <> "" Then
+                            If strJointName.Trim <> "" Then
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("JointName").ObjectFormat.EnableSuppress = False
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("lbljointName").ObjectFormat.EnableSuppress = False
                                 m_cr.m_Report.ReportDefinition.Areas("PageHeaderArea1").Sections(0).ReportObjects("text9").ObjectFormat.EnableSuppress = False
