@@ -245,7 +245,7 @@ Partial Public Class dALM
                 Return Nothing
             End If
             'create report
-            If rcl.GetReport(10024, RptFileTypeEnum.PDF, True) Then 'ReportId.RptALMFdPeriodAmt = 10024 frmFD
+            If rcl.GetReport(ReportId.RptALMFdPeriodAmt, RptFileTypeEnum.PDF, True) Then 'frmFD
                 rcl.m_Report.Database.Tables(0).SetDataSource(tblFinalData)
                 With rcl.m_Report
                     CType(.ReportDefinition.Areas(1).Sections(0).ReportObjects("Title0"), CrystalDecisions.CrystalReports.Engine.TextObject).Text = ColHead(0)
