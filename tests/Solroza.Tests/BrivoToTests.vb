@@ -65,7 +65,7 @@ Public Class BrivoToTests
                                               End Sub)
     End Sub
 
-    ' Issue 28: an inward RTGS/NEFT file of two rows, one to an SB account and one to a loan account, posted
+    ' An inward RTGS/NEFT file of two rows, one to an SB account and one to a loan account, posted
     ' through the web method in the host (both legs of each row, rows flagged, the loan row split by
     ' FillLoanInfo); a second call finds nothing.
     ' The host runs from a copy of the site with the client's connection file and the RTGS settings.
@@ -173,7 +173,7 @@ Public Class BrivoToTests
         Assert.Equal(1500D, CDec(spl.Rows(0)("MOFAmount")))
     End Sub
 
-    ' Issue 62: a loan whose charges, penal and interest outstanding are each below the row's amount but
+    ' A loan whose charges, penal and interest outstanding are each below the row's amount but
     ' together above it. The heads take the amount in order (charges 600, penal 500, interest the 400 left)
     ' and principal gets 0, not the negative rest of 1500 - 1800.
     Private Const SplitFileID As Integer = 6201
