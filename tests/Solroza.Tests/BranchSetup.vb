@@ -69,7 +69,7 @@ Friend Module BranchSetup
     Public Function Voucher(ByVal br As Integer, ByVal acno As Double, ByVal crdr As EnumClass.TransactionNatureEnum, ByVal amount As Decimal,
                             ByVal particulars As String, Optional ByVal day As Date = #12/14/2026#) As bDailyTransactions
         Return New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = br, .TrnDate = day,
-            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = 3, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
+            .AcNo = acno, .CrDr = crdr, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.Transfer, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer,
             .VoucherType = If(crdr = EnumClass.TransactionNatureEnum.TransferDebit, EnumClass.VoucherTypesEnum.DebitVoucher, EnumClass.VoucherTypesEnum.CreditVoucher),
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = particulars, .OperatorID = 1, .EntryNode = 3}
     End Function

@@ -138,13 +138,13 @@ Public Class ChequeJobTests
     Private Shared Sub Transfer(ByVal drAcno As Double, ByVal crAcno As Double, ByVal amount As Decimal, ByVal chq As Integer,
                                 Optional ByVal beforePass As Action(Of bDailyTransactions) = Nothing)
         Dim dr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = #12/14/2026#,
-            .AcNo = drAcno, .CrDr = EnumClass.TransactionNatureEnum.TransferDebit, .Amount = amount, .TrnType = 3,
+            .AcNo = drAcno, .CrDr = EnumClass.TransactionNatureEnum.TransferDebit, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.Transfer,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.PaymentVoucher,
             .ChequeNumber = chq, .ChequeAlpha = If(chq = 0, "", Series), .ChequeDate = #12/14/2026#,
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3}
         Assert.True(dr.InsertUpdateRecord(), dr.ErrorStr)
         Dim cr As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.Entry, .BranchCode = 1001, .TrnDate = #12/14/2026#,
-            .AcNo = crAcno, .CrDr = EnumClass.TransactionNatureEnum.Credit, .Amount = amount, .TrnType = 3,
+            .AcNo = crAcno, .CrDr = EnumClass.TransactionNatureEnum.Credit, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.Transfer,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.Transfer, .VoucherType = EnumClass.VoucherTypesEnum.CreditVoucher,
             .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount, .Particulars = "J10 CHEQUE", .OperatorID = 1, .EntryNode = 3,
             .ScrollID = dr.ScrollID, .TDBatchNumber = dr.TDBatchNumber}

@@ -235,7 +235,7 @@ Public Class ClearingJobTests
     ' A clearing debit of an inward cheque on the account, as the branch posts it.
     Friend Shared Function InwardDebit(ByVal acno As Double, ByVal amount As Decimal, ByVal chq As Integer) As bDailyTransactions
         Dim v As New bDailyTransactions With {.TrnProcessType = EnumClass.TransProcessEnum.ClearingTransaction, .BranchCode = 1001,
-            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = 2,
+            .TrnDate = WorkingDate, .AcNo = acno, .CrDr = EnumClass.TransactionNatureEnum.ClearingDebit, .Amount = amount, .TrnType = EnumClass.TransactionTypeEnum.CLEARING,
             .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule, .VoucherType = EnumClass.VoucherTypesEnum.InwardClearing,
             .ChequeNumber = chq, .ChequeDate = #12/12/2026#, .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = amount,
             .Particulars = "INWARD CLEARING", .OperatorID = 1, .EntryNode = 3}
@@ -267,7 +267,7 @@ Public Class ClearingJobTests
 
     Private Shared Function Cheque(ByVal acno As Double, ByVal bank As Integer, ByVal amount As Decimal, ByVal no As Integer) As bClearingTransactions
         Return New bClearingTransactions With {.BranchCode = 1001, .Acno = acno, .Amount = amount, .ClgType = 1, .BankCode = bank,
-            .ClgBranch = 1, .TrnType = 2, .CrDr = EnumClass.TransactionNatureEnum.ClearingCredit, .ChequeNumber = no, .ChequeDate = #12/10/2026#, .drawername = "DRAWER " & no,
+            .ClgBranch = 1, .TrnType = EnumClass.TransactionTypeEnum.CLEARING, .CrDr = EnumClass.TransactionNatureEnum.ClearingCredit, .ChequeNumber = no, .ChequeDate = #12/10/2026#, .drawername = "DRAWER " & no,
             .VoucherType = EnumClass.VoucherTypesEnum.Clg_Transfer, .VoucherTakenFrom = EnumClass.ModuleTypesEnum.ClearingModule,
             .CurrencyCode = "INR", .OperatorID = 1, .EntryNode = 3, .Particulars = "CLEARING"}
     End Function

@@ -135,7 +135,7 @@ Public Class GovernmentJobTests
     ' A cash credit to the account, passed; gives the voucher's number.
     Private Shared Function Cash(ByVal acno As Double, ByVal amount As Decimal, ByVal particulars As String) As Integer
         Dim v As bDailyTransactions = Voucher(Br, acno, EnumClass.TransactionNatureEnum.CashCredit, amount, particulars)
-        v.TrnType = 1
+        v.TrnType = EnumClass.TransactionTypeEnum.CASH
         Assert.True(v.IsValid(), v.ErrorStr)
         Assert.True(v.InsertUpdateRecord(), v.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
