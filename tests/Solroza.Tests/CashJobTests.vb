@@ -324,7 +324,7 @@ Public Class CashJobTests
         ' The voucher is a cash credit (1) or cash debit (4); the drawer reads receipts and payments under
         ' the names this class compares with.
         Dim receipt As Boolean = optionId = EnumClass.eReceiptPayment.AcToAcReceipt
-        Dim crdr As Short = If(receipt, 1S, 4S)
+        Dim crdr As Short = If(receipt, EnumClass.TransactionNatureEnum.CashCredit, EnumClass.TransactionNatureEnum.CashDebit)
         Dim t As New bCashierTransactions With {.BranchCode = 1001, .TrnDate = WorkingDate, .CashierNumber = CShort(teller),
             .CashierID = CShort(teller), .EntryNode = terminal, .OptionId = optionId, .AcNo = acno,
             .CrDr = If(receipt, EnumClass.TransactionNatureEnum.ClearingCredit, EnumClass.TransactionNatureEnum.CashDebit),
