@@ -315,7 +315,7 @@ Public Class BillsJobTests
         Assert.True(passed.GetRecord(Br, control.Code, bill.ibcnumber, yr))
         Assert.Equal(1S, passed.isBookingAuthorised)
         Assert.Equal(EnumClass.IBCStatusEnum.IBCBookSupAuth, CType(passed.Status, EnumClass.IBCStatusEnum))
-        Assert.Equal(12000D, CDec(passed.billamount))
+        Assert.Equal(12000D, passed.billamount)
     End Sub
 
     <Fact>

@@ -101,7 +101,7 @@ Public Class DailyDepositJobTests
         Dim dm As New bDepositMaster
         Assert.True(dm.GetRecord(dd2, 1))
         Assert.Equal(70D, dm.DepositAmount)
-        Assert.Equal(1S, CShort(dm.PaidInstallment))
+        Assert.Equal(1S, dm.PaidInstallment)
     End Sub
 
     <Fact>

@@ -80,7 +80,7 @@ Public Class LockerJobTests
         Assert.True(New bSafeCustody().Pass(1001, custody.ReceiptNo, checker, 3))
         Dim kept As New bSafeCustody
         Assert.True(kept.GetRecord(1001, custody.ReceiptNo))
-        Assert.Equal(1S, CShort(kept.Authorised))
+        Assert.Equal(1S, kept.Authorised)
         Assert.Equal(2, CInt(kept.ContentQty))
     End Sub
 
@@ -139,7 +139,7 @@ Public Class LockerJobTests
             Assert.Equal(3800D, Balance(sb))
             Dim saved As New bLockerOperationCharges
             Assert.True(saved.GetRecord(chargeNo))
-            Assert.NotEqual(0, CInt(saved.DailyTrnAuto))
+            Assert.NotEqual(0, saved.DailyTrnAuto)
         Next
         Assert.Equal(income + 2400D, Balance(RentHead, True))
     End Sub
