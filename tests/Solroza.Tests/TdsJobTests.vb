@@ -35,7 +35,7 @@ Public Class TdsJobTests
         Assert.False(interest.IsTDSApplicable(small, 8000D, rate))
         Dim tds As New bTDSMaster With {.BranchCode = Br, .AcNo = fd, .CustNo = cust, .ITCode = TaxCode, .TrnDate = WorkingDate,
             .InterestAmount = 12000D, .TaxRate = CDec(rate), .TDSAmount = 12000D * CDec(rate) / 100, .Operator_Renamed = 1,
-            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 1200D, .ReversalInd = 1, .Accounting = 1}
+            .CurrencyCode = "INR", .CurrencyRate = 1, .CurrencyAmount = 1200D, .ReversalInd = EnumClass.TDSReversalIndEnum.enmDebitReversal, .Accounting = EnumClass.TDSAccountingEnum.enmTrfToIntAcc}
         Assert.True(tds.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim entered As DataTable = New bTDSMaster().GetListForTDSQry(fd, 0)
         Assert.Equal(1, entered.Rows.Count)
