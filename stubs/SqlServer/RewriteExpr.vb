@@ -76,13 +76,13 @@ Partial Public Module Rewrite
         End While
     End Sub
 
-    Private Function Call1(ByVal fname As String, ByVal args As List(Of Tok)) As List(Of Tok)
+    Private Function FuncCall(ByVal fname As String, ByVal args As List(Of Tok)) As List(Of Tok)
         Return New List(Of Tok) From {New Tok(TT.W, fname, True), Grp(args)}
     End Function
 
     Private Function CastTo(ByVal ex As List(Of Tok), ByVal ty As String) As List(Of Tok)
         ' T-SQL cuts the fraction off when making an integer; PostgreSQL rounds
-        If (ty = "int" OrElse ty = "bigint" OrElse ty = "smallint") AndAlso Not (ex.Count = 1 AndAlso ex(0).K = TT.N AndAlso Not ex(0).T.Contains(".")) Then ex = Call1("tsql_trunc", ex)
+        If (ty = "int" OrElse ty = "bigint" OrElse ty = "smallint") AndAlso Not (ex.Count = 1 AndAlso ex(0).K = TT.N AndAlso Not ex(0).T.Contains(".")) Then ex = FuncCall("tsql_trunc", ex)
         Dim k As New List(Of Tok)(ex) : k.Add(Raw("AS " & ty))
         Return New List(Of Tok) From {New Tok(TT.W, "CAST"), Grp(k)}
     End Function
@@ -102,15 +102,15 @@ Partial Public Module Rewrite
             Case "ISNULL", "COALESCE"
                 If a.Count = 2 Then
                     Dim s = Lit(a(1))
-                    If s IsNot Nothing Then Return Call1("isnull_lit", Join({a(0), New List(Of Tok) From {Raw(s & "::text")}}))
+                    If s IsNot Nothing Then Return FuncCall("isnull_lit", Join({a(0), New List(Of Tok) From {Raw(s & "::text")}}))
                 End If
             Case "CONVERT"
                 If a.Count >= 2 AndAlso a(0).Count > 0 Then
                     Dim used As Integer
                     Dim ty = TypeAt(a(0), 0, False, used)
                     If a.Count = 3 Then
-                        If IsStringType(ty) Then Return CastTo(Call1("tsql_convert", Join({a(1), a(2)})), ty)
-                        If ty = "timestamp" OrElse ty = "date" Then Return CastTo(Call1("tsql_todate", Join({a(1), a(2)})), ty)
+                        If IsStringType(ty) Then Return CastTo(FuncCall("tsql_convert", Join({a(1), a(2)})), ty)
+                        If ty = "timestamp" OrElse ty = "date" Then Return CastTo(FuncCall("tsql_todate", Join({a(1), a(2)})), ty)
                     End If
                     Return CastTo(a(1), ty)
                 End If
@@ -127,13 +127,13 @@ Partial Public Module Rewrite
                 If a(0).Count = 1 AndAlso a(0)(0).K = TT.W Then
                     Dim p As String = Nothing
                     If DateParts.TryGetValue(a(0)(0).T, p) Then a(0)(0) = New Tok(TT.S, "'" & p & "'")
-                    Return Call1(name.T.ToLowerInvariant(), Join(a))
+                    Return FuncCall(name.T.ToLowerInvariant(), Join(a))
                 End If
-            Case "CHAR" : Return Call1("chr", g.Kids)
-            Case "REPLACE" : Return Call1("tsql_replace", g.Kids)
-            Case "LOG" : If a.Count = 1 Then Return Call1("ln", g.Kids)
-            Case "LOG10" : Return Call1("log", g.Kids)
-            Case "COUNT_BIG" : Return Call1("count", g.Kids)
+            Case "CHAR" : Return FuncCall("chr", g.Kids)
+            Case "REPLACE" : Return FuncCall("tsql_replace", g.Kids)
+            Case "LOG" : If a.Count = 1 Then Return FuncCall("ln", g.Kids)
+            Case "LOG10" : Return FuncCall("log", g.Kids)
+            Case "COUNT_BIG" : Return FuncCall("count", g.Kids)
             Case "IDENTITY" : If a(0).Count > 0 AndAlso a(0)(0).K = TT.W Then Return New List(Of Tok) From {Raw("row_number() OVER ()")}
         End Select
         Return Nothing
@@ -365,7 +365,7 @@ Partial Public Module Rewrite
                 If b < i AndAlso Not (setNow AndAlso b > 0 AndAlso l(b - 1).Is("SET", ",")) Then
                     Dim lhs = l.GetRange(b, i - b)
                     l.RemoveRange(b, i - b + 2)
-                    Dim rep = Call1("tsql_isblank", lhs)
+                    Dim rep = FuncCall("tsql_isblank", lhs)
                     If t.T = "<>" Then rep.Insert(0, Raw("NOT"))
                     l.InsertRange(b, rep)
                     i = b + rep.Count : Continue While
