@@ -226,8 +226,7 @@ Partial Public Module Rewrite
                 l.RemoveRange(s, e - s)
                 part.Add(Raw("LIMIT " & n))
                 l.Insert(s, Grp(part))
-                e = s + 1
-                p = s + 1 : Return
+                Return
             End If
             l.Insert(e, Raw("LIMIT " & n))
         End If
