@@ -317,8 +317,7 @@ Partial Public Class Engine
                     Return If(Conv.IsNull(args(k - 1)), "(null)", Conv.ToStr(args(k - 1)))
                 End Function)
         End If
-        Dim ex As New TdsException(msgText, number, CByte(Math.Max(0, Math.Min(25, sev))), CByte(Math.Max(0, Math.Min(255, state))))
-        If sev >= 11 Then Throw ex
+        If sev >= 11 Then Throw New TdsException(msgText, number, CByte(Math.Max(0, Math.Min(25, sev))), CByte(Math.Max(0, Math.Min(255, state))))
         sink.Info(msgText, number)
     End Sub
 
