@@ -164,9 +164,9 @@ Partial Public Module Rewrite
         If items.Count > 0 Then l.Add(Kw(keyword)) : l.AddRange(Join(items))
         If conds.Count > 0 Then l.Add(Kw("WHERE")) : l.AddRange(AndAll(conds))
         l.RemoveRange(targetAt, targetLen)
-        Dim tt As New List(Of Tok)(taken)
-        If tt.Count > 1 Then tt.Insert(tt.Count - 1, Kw("AS"))
-        l.InsertRange(targetAt, tt)
+        Dim targetToks As New List(Of Tok)(taken)
+        If targetToks.Count > 1 Then targetToks.Insert(targetToks.Count - 1, Kw("AS"))
+        l.InsertRange(targetAt, targetToks)
     End Sub
 
     ''' <summary>UPDATE a SET ... FROM t a, u WHERE -> UPDATE t AS a SET ... FROM u WHERE.</summary>
