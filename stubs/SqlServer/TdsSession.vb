@@ -303,9 +303,9 @@ Partial Friend Class TdsSession
             End If
             r.ReadUInt16()                                         ' option flags
             While r.BaseStream.Position < len
-                Dim nb = r.ReadByte()
-                If nb = &HFF OrElse nb = &HFE OrElse nb = &H80 Then Exit While   ' next RPC of the batch
-                Dim pname = Encoding.Unicode.GetString(r.ReadBytes(nb * 2))
+                Dim pnameLen = r.ReadByte()
+                If pnameLen = &HFF OrElse pnameLen = &HFE OrElse pnameLen = &H80 Then Exit While   ' next RPC of the batch
+                Dim pname = Encoding.Unicode.GetString(r.ReadBytes(pnameLen * 2))
                 Dim status = r.ReadByte()
                 Dim t = TdsType.ReadTypeInfo(r)
                 c.Params.Add(New SqlParam With {.Name = If(pname = "", Nothing, pname), .SqlType = t.SqlName(), .IsOutput = (status And 1) <> 0, .Value = t.ReadValue(r)})
