@@ -84,7 +84,6 @@ Partial Public Class bChargeCalc
                                         End If
                                         If lbChargesSubPatternSTaxMst.TaxCalcInd = 1 Then
                                             'Charges Calculated Above or Before Tax
-                                            ''30.06.2013 For Bug ID 10225
                                             If pDefChg_CommAmt > 0 AndAlso HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request IsNot Nothing AndAlso (HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 Or HttpContext.Current.Request("IsDel") > 0) Then
                                                 ' The charge is taken back out of the gross, e.g.
                                                 ' 110 at 10%: 110 * 100 / 110 = 100, then 10.
@@ -121,7 +120,6 @@ Partial Public Class bChargeCalc
                                     End If
                                     lBsTaxMaster = Nothing
                                     If lbChargesSubPatternSTaxMst.TaxCalcInd = 1 Then
-                                        ''30.06.2013 For Bug ID 10225
                                         If pDefChg_CommAmt > 0 AndAlso HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request IsNot Nothing AndAlso (HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 Or HttpContext.Current.Request("IsDel") > 0) Then
                                             pInOutComm_Chg = pInOutComm_Chg - lTotalTaxAmt
                                         End If
@@ -158,7 +156,6 @@ Partial Public Class bChargeCalc
                                                 lAddOnTaxAmount = lAddOnTaxAmount - (lAddOnTaxAmount * lTaxPercentage / 100)
                                             End If
                                             GetServiceTaxApplicableAUCB = GetServiceTaxApplicableAUCB + lAddOnTaxAmount
-                                            ''30.06.2013 For Bug ID 10225
                                             If lbChargesSubPatternSTaxMst.TaxCalcInd = 1 AndAlso pDefChg_CommAmt > 0 AndAlso HttpContext.Current IsNot Nothing AndAlso HttpContext.Current.Request IsNot Nothing AndAlso (HttpContext.Current.Request("Autho") = 1 Or HttpContext.Current.Request("IsView") = 1 Or HttpContext.Current.Request("PrintPage") = 1 Or HttpContext.Current.Request("IsDel") > 0) Then
                                                 pInOutComm_Chg = pInOutComm_Chg - lAddOnTaxAmount
                                             End If
