@@ -3,8 +3,8 @@ Option Explicit On
 
 Imports Solroza.Banking.CBS.CBSProc.basGen
 Imports Solroza.Banking.CBS.Enums
-Imports Solroza.Banking.CBS.Enums.EnumClass 'Added for bug 30658 24/07/2013
-Imports Solroza.Banking.CBS.Enums.EnumCharges 'Added for bug 30658 24/07/2013
+Imports Solroza.Banking.CBS.Enums.EnumClass
+Imports Solroza.Banking.CBS.Enums.EnumCharges
 
 Partial Public Class bChargeCalcARS
     Inherits BusinessCommon
@@ -15,7 +15,7 @@ Partial Public Class bChargeCalcARS
     Optional ByVal pBranchCode As Integer = 0) As Double
 
 
-        Dim mBrMaster As bBranchMaster 'Variable created for Bug
+        Dim mBrMaster As bBranchMaster
         Dim mData As CBSData.dChargeCalc
         Dim mCurrency As String = ""
         Dim iBrCode As Integer
@@ -55,7 +55,7 @@ Partial Public Class bChargeCalcARS
         Catch ex As Exception
             Throw LANVOVEXError(ex, "GetPlAcNoForChg", gModuleName)
         Finally
-            mBrMaster = Nothing 'Object destroyed for Bug
+            mBrMaster = Nothing
             mData = Nothing
         End Try
 
@@ -74,10 +74,8 @@ Partial Public Class bChargeCalcARS
         Dim mCommSlab As Integer
         Dim mCommToPayFix As Decimal
 
-        'Added to fix bug 11806
         Dim GrandTotal As Decimal
         Dim mTotalCount As Short
-        'End Addition
 
         Try
 
@@ -99,9 +97,9 @@ Partial Public Class bChargeCalcARS
                 Exit Function
             End If
 
-            GrandTotal = 0 'Added to fix bug 11806
+            GrandTotal = 0
 
-            mTotalCount = mTotalCount + 1 'Addition for Bug-47442 Applying Daily Deposite Slab wise. Actually its the amt or slab
+            mTotalCount = mTotalCount + 1 'Applying Daily Deposite Slab wise. Actually its the amt or slab
 
             ' Assigning the Decimal amount to an Integer rounds it to a whole number, with
             ' ties going to the even number: 10.5 becomes 10 and 11.5 becomes 12.
@@ -109,7 +107,7 @@ Partial Public Class bChargeCalcARS
 
             ' Only the first slab row is read, so the premature reversal is charged as a
             ' single slab.
-            If mDBData.Rows(0).Item("BlockNo") > 0 Then 'Condition Added for Bug-41300
+            If mDBData.Rows(0).Item("BlockNo") > 0 Then
                 ' Units are the amount divided by BlockNo, less the free units. For example,
                 ' 1000 with BlockNo 100 and Free 2 gives 10 - 2 = 8 chargeable units. With
                 ' BlockNo 0 the amount itself is the unit count.
@@ -137,7 +135,7 @@ Partial Public Class bChargeCalcARS
             If mSearchDate > 0 Then
 
                 If IsDBNull(mDBData.Rows(0).Item("Percentage")) OrElse mDBData.Rows(0).Item("Percentage") <= 0 Then
-                    If mDBData.Rows(0).Item("BlockNo") > 0 Then 'Condition Added for Bug-41300
+                    If mDBData.Rows(0).Item("BlockNo") > 0 Then
                         '//If percentage plan
                         '//Get per unit charge
                         '//Uptill the block limit
@@ -360,7 +358,7 @@ Partial Public Class bChargeCalcARS
 
                         '****** SLAB DEPENDENT COMMISSION ******
 
-                        If mRowSlab("BlockNo") > 0 Then 'Condition Added for Bug-41300
+                        If mRowSlab("BlockNo") > 0 Then
                             ' The same unit rule as the reversal applies: the count divided by
                             ' BlockNo less the free units, or the count itself when BlockNo is
                             ' 0.
@@ -384,7 +382,7 @@ Partial Public Class bChargeCalcARS
 
 
                             If IsDBNull(mRowSlab("Percentage")) OrElse mRowSlab("Percentage") <= 0 Then
-                                If mRowSlab("BlockNo") > 0 Then 'Condition Added for Bug-41300
+                                If mRowSlab("BlockNo") > 0 Then
                                     '//If percentage plan
                                     '//Get per unit charge
                                     '//Uptill the block limit
