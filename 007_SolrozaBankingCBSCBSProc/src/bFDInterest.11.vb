@@ -79,7 +79,6 @@ Partial Public Class bFDInterest
 
             For Each row As DataRow In aRS1.Rows
                 'Code Added regarding Account With Status=9 and without ClosingDate
-                'Ticket: VBCBS-1096
                 If row("Status") = 9 Then
                     ' Closed deposits need a closing date strictly after pFiscalDate; a closing
                     ' date equal to it is skipped even though the query admits it.
@@ -152,7 +151,7 @@ Partial Public Class bFDInterest
                                 Counter = Counter + 1
                             Loop
                             'Take a day off the provision date if the RD A/c is opened on the
-                            'provision date (BUG ID : 1753)
+                            'provision date
                             If row("DepositDate") = provsiondefferedFrom _
                                 And Counter <> 0 Then provsiondefferedFrom = DateAdd(DateInterval.Day, -1, provsiondefferedFrom)
 
