@@ -609,7 +609,6 @@ ExitFn:
 
     Public Function getCharges(ByVal pStrGuaranteeType As String, ByVal pCurGuarAmt As Decimal, ByVal pBrCode As Integer, ByVal pdblAcNo As Double, ByRef pRetCurMinChg As Decimal) As Decimal
         'Purpose: To calculate the charge or min charge for the given guarantee amount
-        'Page 1534 Sl No. 2074 Mantis no-78
 
         Dim objCharge As bChargeCalc
         Dim objGCtrl As bGuaranteeCtrl
@@ -671,7 +670,6 @@ ExitFn:
     Public Function GetDefaultMinCharge(ByVal pCurGuarAmt As Decimal, ByVal pBrCode As Integer,
                                         ByVal pdblAcNo As Double) As Decimal
         'Purpose: To Calculate default min charge
-        'Mantis no-78 SrNo.~2074
 
         Dim objCharge As bChargeCalc
         Dim objGCtrl As bGuaranteeCtrl
