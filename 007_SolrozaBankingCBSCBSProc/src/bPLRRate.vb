@@ -843,7 +843,7 @@ Public Class bPLRRate
             Dim objRunningNos As bRunningNumbers
             For i = 0 To dt.Rows.Count - 1
                 lngAcno = CLng(GetDoubleValue(dt.Rows(i).Item("Acno")))
-                ' Issue ID ILWAN00006031 - Exception of unset object reference wrt change of rate at HO level resolved
+                ' Exception of unset object reference wrt change of rate at HO level resolved
                 objAccount = New bAccounts
                 objAccount.NewAccountInitialise()
                 If objAccount.GetRecord(lngAcno, Nothing, 0, 0, True, True) Then
@@ -966,7 +966,7 @@ NextAc:
             Dim objRunningNos As bRunningNumbers
             For i = 0 To dt.Rows.Count - 1
                 lngAcno = CLng(GetDoubleValue(dt.Rows(i).Item("Acno")))
-                ' Issue ID ILWAN00006031 - Exception of unset object reference wrt change of rate at HO level resolved
+                ' Exception of unset object reference wrt change of rate at HO level resolved
                 objAccount = New bAccounts
                 objAccount.NewAccountInitialise()
                 If objAccount.GetRecord(lngAcno, Nothing, 0, 0, True, True) Then
