@@ -62,7 +62,6 @@ Partial Public Class bocc
                 dr("nodenumber") = IIf(nodenumber = 0, DBNull.Value, nodenumber)
                 dr("days") = IIf(Days = 0, DBNull.Value, Days)
                 dr("basetype") = IIf(BaseType = 0, DBNull.Value, BaseType)
-                '''' bug 34912 & 34913
                 dr("OrgDueDate") = IIf(IsDate(OrgDueDate) = False, DBNull.Value, OrgDueDate)
                 ' Purchase fields are written for BaseType 2 or 3 bills, and for operations 9 and
                 ' 16 whatever the BaseType.
