@@ -87,7 +87,7 @@ Partial Public Class uDailyTransactions
                     If IsValidHOPayment() = False Then IsValidMain = False
                 Case VoucherTypesEnum.gVchIBITPayment, VoucherTypesEnum.gVchIBITReversal
                     If IBIT.IsValid = False Then IsValidMain = False : ErrorStr = ErrorStr & IBIT.ErrorStr
-                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBulkPayment 'bug 26666
+                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBulkPayment
                     If tBaseType <> BaseTypeEnum.LoansAndAdvances Then
                         IsValidMain = False
                         ErrorStr = ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0103") & "|"
@@ -163,7 +163,7 @@ Partial Public Class uDailyTransactions
             End If
 
             Select Case VoucherType
-                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment 'bug 26666
+                Case VoucherTypesEnum.Ecs_Lcp, VoucherTypesEnum.gVchBLInterestCharged, VoucherTypesEnum.gVchBLPartialPayment, VoucherTypesEnum.gVchBLServicingReversal, VoucherTypesEnum.gVchBulkPayment
                     Select Case tBaseType
                         Case BaseTypeEnum.LoansAndAdvances
                             If VoucherType = VoucherTypesEnum.Ecs_Lcp Then
