@@ -122,7 +122,6 @@ Partial Public Class uDailyTransactions
             If dblAcBaseCurrencyNostro = 0 And dblTrnBaseCurrencyNostro > 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0650"), pstrAcCurrencyCode) & "|"
-                    'CBS-005 end
                 Else
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0532"), pstrAcCurrencyCode))
                     exit Function
@@ -130,7 +129,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblAcBaseCurrencyNostro > 0 And dblTrnBaseCurrencyNostro = 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0653"), pstrTrnCurrencyCode) & "|"
-                    'CBS-005 end
                 Else
                     RaiseEvent NotifyEventMsg(String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0533"), pstrTrnCurrencyCode))
                     exit Function
@@ -138,7 +136,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblAcBaseCurrencyNostro = 0 And dblTrnBaseCurrencyNostro = 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0654"), pstrAcCurrencyCode, pstrTrnCurrencyCode) & "|"
-                    'CBS-005 end
                 Else
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0534"))
                     exit Function
@@ -148,7 +145,7 @@ Partial Public Class uDailyTransactions
                 mvarTrnDate = pTrnDate
                 mvarAcNo = dblAcBaseCurrencyNostro
                 mvarAmount = pcrTrnAmt
-                mvarCurrencyCode = pstrTrnCurrencyCode  'cr0510
+                mvarCurrencyCode = pstrTrnCurrencyCode
                 mvarCurrencyAmount = pcrCurrencyAmt
                 mvarCurrencyRate = pcrCurrencyRate
                 ' Natures whose value is at or below TransferCredit get a TransferDebit on the
@@ -249,7 +246,6 @@ Partial Public Class uDailyTransactions
             If dblNostroAcno = 0 And dblTrnNostroAcno > 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0650"), pstrAcCurrency) & "|"
-                    'CBS-005 end
                 Else
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0448"), pstrAcCurrency) & "|"
                 End If
@@ -257,7 +253,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblTrnNostroAcno = 0 And dblNostroAcno > 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0653"), pstrTransCurrency) & "|"
-                    'CBS-005 end
                 Else
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0448"), pstrTransCurrency) & "|"
                 End If
@@ -265,7 +260,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblNostroAcno = 0 And dblTrnNostroAcno = 0 Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0654"), pstrAcCurrency, pstrTransCurrency) & "|"
-                    'CBS-005 end
                 Else
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0449"), pstrAcCurrency, pstrTransCurrency) & "|"
                 End If
@@ -273,7 +267,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblNostroAcno > 0 And Trim(gAccountName(dblNostroAcno)) = "" Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0651"), pstrAcCurrency) & "|"
-                    'CBS-005 end
                 Else
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0450"), pstrAcCurrency) & "|"
                 End If
@@ -281,7 +274,6 @@ Partial Public Class uDailyTransactions
             ElseIf dblTrnNostroAcno > 0 And Trim(gAccountName(dblTrnNostroAcno)) = "" Then
                 If blnNonMonetaryGLCurrency Then
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0651"), pstrTransCurrency) & "|"
-                    'CBS-005 end
                 Else
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessResource.TransResource, "Trn0450"), pstrTransCurrency) & "|"
                 End If
@@ -353,9 +345,7 @@ Partial Public Class uDailyTransactions
             mvarVoucherType = VoucherTypesEnum.TellerAccountVchr
             mvarVoucherTakenFrom = ModuleTypesEnum.DailyTransactions
             mvarAmount = pAmount
-            'cr0510
             mvarCurrencyCode = gAcCurrency(mvarAcNo)
-            'cr0510
             mvarCrDr = CType(pCrDr, TransactionNatureEnum)
             mvarTrnType = TransactionTypeEnum.CASH
             mvarAuthorised = ChequeStatusEnum.NotCleared
