@@ -92,15 +92,14 @@ Partial Public Class bBankParameters
                 ' not the property name, when tracing where this setting comes from.
                 mvarABBGLAccountNumber = IIf(IsDBNull(.Item("abbglaccount")), 0, .Item("abbglaccount"))
                 mvarDBBackupPath = IIf(IsDBNull(.Item("DBBackupPath")), "", .Item("DBBackupPath"))
-                'TC280920140009 : Initial GL A/C for P&L
+                'Initial GL A/C for P&L
                 mvarPLInitYearEndGLAcno = IIf(IsDBNull(.Item("PLInitYearEndGLAcno")), 0, .Item("PLInitYearEndGLAcno"))
                 mvarDraftInitYearEndGLAcno = IIf(IsDBNull(.Item("DraftInitYearEndGLAcno")), 0, .Item("DraftInitYearEndGLAcno"))
-                'TC111120150040 Base Currency Parameter added
+                'Base Currency Parameter added
                 mvarBaseCurrency = IIf(IsDBNull(.Item("BaseCurrency")), "", .Item("BaseCurrency"))
                 mvarTellerGLAcEntryReqd = IIf(IsDBNull(.Item("TellerGLAcEntryReqd")), 0, .Item("TellerGLAcEntryReqd"))
                 mvarCustGuaranteeLineReqd = IIf(IsDBNull(.Item("CustGuaranteeLineReqd")), 0, .Item("CustGuaranteeLineReqd"))
                 mvarEbankingPinDuration = IIf(IsDBNull(.Item("EbankingPinDuration")), 0, .Item("EbankingPinDuration"))
-                'TC060420190635
                 mvarSIPriority = IIf(IsDBNull(.Item("SIPriority")), "", .Item("SIPriority"))
                 mvarCustomerKYC = IIf(IsDBNull(.Item("CustomerKYC")), 0, .Item("CustomerKYC"))
                 mvarShowSecondDate = IIf(IsDBNull(.Item("ShowSecondDate")), 0, .Item("ShowSecondDate"))
@@ -108,16 +107,11 @@ Partial Public Class bBankParameters
                 mvarCustAditionalInfo = IIf(IsDBNull(.Item("CustAditionalInfo")), 0, .Item("CustAditionalInfo"))
                 mvarBrReqdForHOChqStkIssue = IIf(IsDBNull(.Item("BrReqdForHOChqStkIssue")), 0, .Item("BrReqdForHOChqStkIssue"))
 
-                '#4013
-                '#3871
                 mvarBankNature = IIf(IsDBNull(.Item("BankNature")), 0, .Item("BankNature"))
 
-                'TC211020160095 
                 mvarCustAuthoNotReq = IIf(IsDBNull(.Item("CustAuthoNotReq")), 0, .Item("CustAuthoNotReq"))
 
-                'TC010920170051
                 mvarCustCrLine = IIf(IsDBNull(.Item("CustCrLine")), 0, .Item("CustCrLine"))
-                'TC081220170295
                 mvarOnlineVoucherPrint = IIf(IsDBNull(.Item("OnlineVoucherPrint")), 0, .Item("OnlineVoucherPrint"))
                 mvarDPChkRenewal = IIf(IsDBNull(.Item("DPChkRenewal")), 0, .Item("DPChkRenewal"))
                 mvarECSMandateReq = IIf(IsDBNull(.Item("ECSMandateReq")), 0, .Item("ECSMandateReq"))
@@ -138,23 +132,17 @@ Partial Public Class bBankParameters
                 Else
                     UserMaxLoginAttempts = .Item("UserMaxLoginAttempts")
                 End If
-                '#8656
                 mvarOtherDepInTDCashLimit = IIf(IsDBNull(.Item("OtherDepInTDCashLimit")), 0, .Item("OtherDepInTDCashLimit"))
 
-                'TC018
                 mvarShowPLInTrialbalance = IIf(IsDBNull(.Item("showplintrialbalance")), 0, .Item("showplintrialbalance"))
-                'TC040
                 mvarNPAOnline = IIf(IsDBNull(.Item("npaonline")), 0, .Item("npaonline"))
-                'TC231
                 mvarInwClgMultipleAcInvalid = IIf(IsDBNull(.Item("InwClgMultipleAcInvalid")), 0, .Item("InwClgMultipleAcInvalid"))
 
                 ''IBTT
                 mvarAllowCashDepCharge = IIf(IsDBNull(.Item("AllowCashDepCharge")), 0, .Item("AllowCashDepCharge"))
 
-                'TC1252
                 mvarExcludeChgVchForMinBalChg = IIf(IsDBNull(.Item("ExcludeChgVchForMinBalChg")), 0, .Item("ExcludeChgVchForMinBalChg"))
 
-                'TC1471
                 mvarMinBalChgOnDebitOnly = IIf(IsDBNull(.Item("MinBalChgOnDebitOnly")), 0, .Item("MinBalChgOnDebitOnly"))
                 mvarMinBalOnDayBegin = IIf(IsDBNull(.Item("MinBalOnDayBegin")), 0, .Item("MinBalOnDayBegin"))
                 mvarSIExecuteOn = IIf(IsDBNull(.Item("SIExecuteOn")), 0, .Item("SIExecuteOn"))
@@ -173,28 +161,21 @@ Partial Public Class bBankParameters
                 Else
                     mvarDoNotReverseDeletedChqBook = .Item("DoNotReverseDeletedChqBook")
                 End If
-                'NB2883
                 mvarCrPatternCompWithCust = IIf(IsDBNull(.Item("CrPatternCompWithCust")), 0, .Item("CrPatternCompWithCust"))
-                'nb1024
                 mvarRTGSInterfaceBranch = IIf(IsDBNull(.Item("RTGSInterfaceBranch")), 0, .Item("RTGSInterfaceBranch"))
-                'nb1268
                 mvarNPAIntvoucherNotReq = IIf(IsDBNull(.Item("NPAIntvoucherNotReq")), 0, .Item("NPAIntvoucherNotReq"))
-                'NB935
                 mvarMaxLimite = IIf(IsDBNull(.Item("CustLimit")), 0, .Item("CustLimit"))
                 ' SecurePer and UnSecurePer feed the share percentage fields. Both fall back to 0,
                 ' so an unset percentage reads the same as an explicit 0.
                 mvarPerShareSecure = IIf(IsDBNull(.Item("SecurePer")), 0, .Item("SecurePer"))
                 mvarPerShareUnSecure = IIf(IsDBNull(.Item("UnSecurePer")), 0, .Item("UnSecurePer"))
-                'Acno Shif wise Chg Entry Restriction 3192
+                'Acno Shif wise Chg Entry Restriction
                 mvarAcTypeWisechg = IIf(IsDBNull(.Item("AcTypeWisechg")), 0, .Item("AcTypeWisechg"))
-                'ChqNo alphanumeric 4113
+                'ChqNo alphanumeric
                 mvarChequeAlphaRequired = IIf(IsDBNull(.Item("ChequeAlphaRequired")), 0, .Item("ChequeAlphaRequired"))
                 mvarDormantNotAllowed = IIf(IsDBNull(.Item("DormantNotAllowed")), 0, .Item("DormantNotAllowed"))
-                'NB1449
                 mvarCustDocumentCheck = IIf(IsDBNull(.Item("CustDocumentCheck")), 0, .Item("CustDocumentCheck"))
-                'NB1726
                 mvarNotDispLimitExp = IIf(IsDBNull(.Item("NotDispLimitExp")), 0, .Item("NotDispLimitExp"))
-                'NB2293
                 mvarTreasuryDayEndApplicable = IIf(IsDBNull(.Item("TreasuryDayEndApplicable")), 0, .Item("TreasuryDayEndApplicable"))
                 ' Each module's day-end switch and its system lock are separate columns and
                 ' default to 0 independently. A lock can therefore hold a value while its day-end
@@ -204,35 +185,25 @@ Partial Public Class bBankParameters
                 mvarForexSystemLock = IIf(IsDBNull(.Item("ForexSystemLock")), 0, .Item("ForexSystemLock"))
                 mvarCAMSDayEndApplicable = IIf(IsDBNull(.Item("CAMSDayEndApplicable")), 0, .Item("CAMSDayEndApplicable"))
                 mvarCAMSSystemLock = IIf(IsDBNull(.Item("CAMSSystemLock")), 0, .Item("CAMSSystemLock"))
-                'NB1612
                 mvarInsuranceDayEndApplicable = IIf(IsDBNull(.Item("InsuranceDayEndApplicable")), 0, .Item("InsuranceDayEndApplicable"))
                 mvarInsuranceSystemLock = IIf(IsDBNull(.Item("InsuranceSystemLock")), 0, .Item("InsuranceSystemLock"))
-                'NB2519
                 mvarECSFromServiceBr = IIf(IsDBNull(.Item("ECSFromServiceBr")), 0, .Item("ECSFromServiceBr"))
-                'NB2430
                 mvarISMASLive = IIf(IsDBNull(.Item("ISMASLive")), 0, .Item("ISMASLive"))
-                'NB2914
                 mvarSigWithCust = IIf(IsDBNull(.Item("SigWithCust")), 0, .Item("SigWithCust"))
 
-                'NB2865
                 mvarphotosignsizelmt = IIf(IsDBNull(.Item("photosignsizelmt")), 0, .Item("photosignsizelmt"))
 
                 'validate blacklisted customer
                 ValidateBlackListedCust = IIf(IsDBNull(.Item("ValidateBlackListedCust")), 0, .Item("ValidateBlackListedCust"))
 
-                '#11653
                 GLPLCashTranDivertReq = IIf(IsDBNull(.Item("GLPLCashTranDivertReq")), 0, .Item("GLPLCashTranDivertReq"))
 
-                'NB2866
                 ScheduleNoAsPerMaster = IIf(IsDBNull(.Item("ScheduleNoAsPerMaster")), 0, .Item("ScheduleNoAsPerMaster"))
 
-                '#12712
                 directAcOpen = IIf(IsDBNull(.Item("directAcOpen")), 0, .Item("directAcOpen"))
 
-                'NB3151
                 NotUpdMinBalOnChqIss = IIf(IsDBNull(.Item("NotUpdMinBalOnChqIss")), 0, .Item("NotUpdMinBalOnChqIss"))
 
-                'TC31082019047
                 CheckBalanceForPendingChrg = IIf(IsDBNull(.Item("CheckBalForPendChrg")), 0, .Item("CheckBalForPendChrg"))
 
                 AckForTelToTelTrf = IIf(IsDBNull(.Item("AckForTelToTelTrf")), 0, .Item("AckForTelToTelTrf"))
