@@ -55,7 +55,6 @@ Partial Public Class bOCCOBCReceive
                             iOCCOBC = 2
                     End Select
 
-                    '----- Start of fixing UAT-4464 : Occ Batch receive -----
                     'Purpose: Revert back OCC / OBC batch receive
                     If pMarkRecOnly OrElse pRevertRecMark Then
                         If iOCCOBC = 1 Then
@@ -85,7 +84,6 @@ Partial Public Class bOCCOBCReceive
                             lobc.OperationType = EnOBCOperationType.EnAuthOBC
                         End If
                     End If
-                    '----- End of fixing UAT-4464 : Occ Batch receive -----
 
                     If iOCCOBC = 1 Then
                         lCol = locc
@@ -97,7 +95,6 @@ Partial Public Class bOCCOBCReceive
                     If lCol.GetRecord(pBranchCode, vColRecBatch.Item(i).billtype, vColRecBatch.Item(i).number, _
                                 vColRecBatch.Item(i).receiveyear) = True Then
 
-                        '----- Start of fixing UAT-4464 : Occ Batch receive -----
                         'Purpose: If exception raised from receive authorize check than back of the error string into global error string
                         If pMarkRecOnly Then
                             ' When only receiving, a record that refuses receipt passes its own
@@ -109,7 +106,6 @@ Partial Public Class bOCCOBCReceive
                             End If
                         ElseIf pRevertRecMark Then
                         End If
-                        '----- End of fixing UAT-4464 : Occ Batch receive -----
 
                     Else
                         ' A record that cannot be loaded adds its error and is skipped.
@@ -128,7 +124,6 @@ Partial Public Class bOCCOBCReceive
                             lCol.isreceived = CByte(1)
                         End If
 
-                        '----- Start of fixing UAT-4464 : Occ Batch receive -----
                         'Purpose: Redo OCC/ OBC Batch Receive 
                     ElseIf pRevertRecMark Then
                         If iOCCOBC = 1 Then
@@ -136,7 +131,6 @@ Partial Public Class bOCCOBCReceive
                         Else
                             lCol.isreceived = 0
                         End If
-                        '----- End of fixing UAT-4464 : Occ Batch receive -----
 
                     ElseIf pIsRealizeEntry Then
                         With lCol
@@ -272,7 +266,6 @@ Partial Public Class bOCCOBCReceive
                     End If
 
 
-                    '----- Start of fixing UAT-4464 : Occ Batch receive -----
                     'Purpose: Redo/ Revert Ocu Batch Receive 
                     If pIsRealizeEntry Then
                         If iOCCOBC = 1 Then
@@ -298,7 +291,6 @@ Partial Public Class bOCCOBCReceive
                             lCol.OperationType = EnOBCOperationType.EN_REVERT_RECEIVE
                         End If
                     End If
-                    '----- End of fixing UAT-4464 : Occ Batch receive -----
                     If lCol.InsertUpdateRecord(DataUpdateEnum.Update) = False Then fMarkOCCOBCRecAuthorised = False ''this is performed in the DataAccess layer
 
                 Next i
