@@ -99,7 +99,6 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
         Return mChg
     End Function
-    '''Start TMP-537
     Private Function FChGForMthsBelowMinBalForSingleVch(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pIsForChgcalc As Boolean = False, Optional ByVal pPerMonthChgReq As Boolean = False) As Decimal
         Dim mLoopSDt As Date
         Dim mLoopEDt As Date
@@ -240,6 +239,5 @@ NextMonth:
         End Try
         Return mTmpChg
     End Function
-    '''End TMP-537
 
 End Class
