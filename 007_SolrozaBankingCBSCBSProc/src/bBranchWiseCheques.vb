@@ -353,7 +353,7 @@ Public Class bBranchWiseCheques
                 If objCities.GetRecord(objBrn.CityCode) Then
                     ' Only the nodal branch of the branch's own city passes. If the branch or
                     ' its city is not found, the check returns True.
-                    If lgServiceBr <> objCities.NodalBranchCode Then  'CER-12008 and CER-12012
+                    If lgServiceBr <> objCities.NodalBranchCode Then
                         blnTemp = False
                         ' ErrorStr is overwritten, not appended, and ends with "|" like the
                         ' other messages in this class.
