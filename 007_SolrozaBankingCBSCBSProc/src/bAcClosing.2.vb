@@ -336,7 +336,7 @@ Partial Public Class bAcClosing
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0139") & "|"
             End If
 
-            'CAL-150 validations for authorised cheque for A/C close
+            'validations for authorised cheque for A/C close
             If (New dAcClosing).FindIfChqIssueUnauthorised(Acno) Then
                 ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.AccountResource, "Msg0162") & "|"
                 IsAcClosable = False
