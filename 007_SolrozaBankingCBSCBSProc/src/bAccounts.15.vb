@@ -26,7 +26,7 @@ Partial Public Class bAccounts
                 ' GetRecord loads the account into this instance, and the AML check reads that
                 ' loaded state, so it must run first. Accounts that fail to load are skipped.
                 If Me.GetRecord(Row("AcNo"), Nothing, 0, 0.0F, True, True) Then
-                    ' PBI-11805 AML Violation
+                    ' AML Violation
                     'Saving Ac Opened on Previous Day with voucehr date as previous day
                     'FD and Reccuring Ac Matured on previous day
                     IsValidForAMLForDirectAc()
