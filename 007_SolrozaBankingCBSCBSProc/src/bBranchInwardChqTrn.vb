@@ -446,7 +446,7 @@ Public Class bBranchInwardChqTrn
                                     ByVal iSpr As Integer, _
                                     ByVal intPassReject As TransactionPassRejectEnum) As Boolean
 
-        ' BA-1228 : Cheques to branch must be reversed properly
+        ' Cheques to branch must be reversed properly
 
         Dim intStartNo As Integer
         Dim strCurrencyCode As String
