@@ -228,9 +228,7 @@ Partial Public Class bChargeCalcARS
                                 If Not IsNothing(rsAcMst.Columns("YearlyFolio")) Then
                                     fCalculateChgForAcNo(recAcMst("Acno"), recBr("Code"), vcMstSubCat, rec("ChargesNo"), rec("Description"), True, Nothing, True, recAcType("Code"), mvarBrGrade, GetIntegerValue(recAcMst("YearlyFolio")), Val(recAcMst("withballimit") & ""), Val(recAcMst("monthminbal") & ""), Val(recAcMst("ClearBalance") & ""))
                                 Else
-'Enh_2020_15_PER
                                     fCalculateChgForAcNo(recAcMst("Acno"), recBr("Code"), vcMstSubCat, rec("ChargesNo"), rec("Description"), True, Nothing, True, recAcType("Code"), mvarBrGrade, 0, Val(recAcMst("withballimit") & ""), Val(recAcMst("monthminbal") & ""), Val(recAcMst("ClearBalance") & ""))
-'End
                                 End If
 
                             Else
