@@ -475,7 +475,6 @@ Cleanup:
         End Try
     End Function
 
-    'DF251
     'UpdateDataNotFound W.E.F. 16 Aug 2008
     Public Function UpdateDataNotFoundPrint(ByVal lgBranchId As Integer, ByVal lgAuto As Integer) As Boolean
         Dim dlDailyTrn As New dDailytransactions
