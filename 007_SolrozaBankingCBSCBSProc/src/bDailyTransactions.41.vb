@@ -417,7 +417,7 @@ Partial Public Class bDailyTransactions
                                 mPreMatureMonths = .PreMatureMonths
                                 mPreMatureDays = .PreMatureDays
 
-                                'SP-291800 Pre-Mature interest details should store in the Particulars for statement printing
+                                'Pre-Mature interest details should store in the Particulars for statement printing
                                 mvarParticulars = Left(String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0281"), mvarParticulars, mPreMatureRate, mPreMatureMonths, mPreMatureDays), 100)
                             End If
                         End If
