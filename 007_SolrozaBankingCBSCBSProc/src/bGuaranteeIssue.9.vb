@@ -5,7 +5,6 @@ Imports System.Data.SqlClient
 Imports Solroza.Banking.CBS.Enums.EnumClass
 Partial Public Class bGuaranteeIssue
     Inherits BusinessCommon
-    'US135 start
     Private Function AddRecToIncomeLekage(ByVal pBranchCode As Integer, ByVal pTrnDate As Object, ByVal pTrnAuto As Integer, ByVal pPLAcno As Double, ByVal pCrDr As Enums.EnumClass.TransactionNatureEnum, ByVal pParticulars As String, ByVal pChargesNo As Integer) As Boolean
         Try
             Return True
