@@ -299,7 +299,6 @@ Partial Public Class uDailyTransactions
     End Function
 
 
-    'WZ-19644
     'Input 
     'pAcno              =>      AccountNumber GoingTobe Charged
     'pPattern           =>      Pattern of Service Charges
