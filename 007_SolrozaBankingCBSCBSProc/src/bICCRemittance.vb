@@ -779,7 +779,7 @@ Partial Public Class bICCRemittance
             ' is 1, in which case the caller's BatchNo is kept.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain = objdICCRemittance.GetRecord(0, 0, Nothing)                '   The RecordSet is not filled
-                ' with values - rsMain Enh. CL13
+                ' with values - rsMain
                 '   Just to obtain the Structure of the Recordset.
                 If Not (IsMultipleEntry = 1) Then
                     BatchNo = objdICCRemittance.SetNextBatchNumber(BranchCode)
