@@ -562,13 +562,13 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 ' "3" and nothing is logged.
                 If CStr(shPurposeOfFinancing) <> CStr(PurposeOfFinancing) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "PurposeOfFinancing", CStr(shPurposeOfFinancing), "Old PurposeOfFinancing : " & CStr(shPurposeOfFinancing), CStr(PurposeOfFinancing), "New PurposeOfFinancing : " & CStr(PurposeOfFinancing), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(shContractNegativeStatus) <> CStr(ContractNegativeStatus) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "ContractNegativeStatus", CStr(shContractNegativeStatus), "Old ContractNegativeStatus : " & CStr(shContractNegativeStatus), CStr(ContractNegativeStatus), "New ContractNegativeStatus : " & CStr(ContractNegativeStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
@@ -576,19 +576,19 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 ' assigned therefore matches a NULL column and is not logged.
                 If str_BirthSurname <> BirthSurname Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "BirthSurname", str_BirthSurname, "Old BirthSurname : " & str_BirthSurname, BirthSurname, "New BirthSurname : " & BirthSurname, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(FinStatus) <> CStr(FateStatus) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "FateStatus", CStr(FinStatus), "Old FateStatus : " & CStr(FinStatus), CStr(FateStatus), "New FateStatus : " & CStr(FateStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_BusinessName <> BusinessName Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "BusinessName", str_BusinessName, "Old BusinessName : " & str_BusinessName, BusinessName, "New BusinessName : " & BusinessName, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
@@ -596,79 +596,79 @@ Public Class bCIBILGapDataEntry : Inherits BusinessCommon
                 ' property must format the same to count as unchanged.
                 If CStr(dbl_MonthlyExpense) <> CStr(MonthlyExpense) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "MonthlyExpense", CStr(dbl_MonthlyExpense), "Old MonthlyExpense : " & CStr(dbl_MonthlyExpense), CStr(MonthlyExpense), "New MonthlyExpense : " & CStr(MonthlyExpense), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(IndNegativeStatus) <> CStr(IndividualNegativeStatus) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "IndividualNegativeStatus", CStr(IndNegativeStatus), "Old IndividualNegativeStatus : " & CStr(IndNegativeStatus), CStr(IndividualNegativeStatus), "New IndividualNegativeStatus : " & CStr(IndividualNegativeStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If sNewTazkiraNumber <> NewTazkiraNumber Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "NewTazkiraNumber", sNewTazkiraNumber, "Old NewTazkiraNumber : " & sNewTazkiraNumber, NewTazkiraNumber, "New NewTazkiraNumber : " & NewTazkiraNumber, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(lngPassportIssuerCountry) <> CStr(PassportIssuerCountry) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "PassportIssuerCountry", CStr(lngPassportIssuerCountry), "Old PassportIssuerCountry : " & CStr(lngPassportIssuerCountry), CStr(PassportIssuerCountry), "New PassportIssuerCountry : " & CStr(PassportIssuerCountry), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_ForeignUniqueId <> ForeignUniqueId Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "ForeignUniqueId", str_ForeignUniqueId, "Old ForeignUniqueId : " & str_ForeignUniqueId, ForeignUniqueId, "New ForeignUniqueId : " & ForeignUniqueId, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_LabourCard <> LabourCard Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "LabourCard", str_LabourCard, "Old LabourCard : " & str_LabourCard, LabourCard, "New LabourCard : " & LabourCard, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If IndResPostalCode <> IndividualResPostalCode Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "IndividualResPostalCode", IndResPostalCode, "Old IndividualResPostalCode : " & IndResPostalCode, IndividualResPostalCode, "New IndividualResPostalCode : " & IndividualResPostalCode, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_TradeName <> TradeName Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "TradeName", str_TradeName, "Old TradeName : " & str_TradeName, TradeName, "New TradeName : " & TradeName, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(shLegalForm) <> CStr(LegalForm) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "LegalForm", CStr(shLegalForm), "Old LegalForm : " & CStr(shLegalForm), CStr(LegalForm), "New LegalForm : " & CStr(LegalForm), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(int_BusinessStatus) <> CStr(BusinessStatus) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "BusinessStatus", CStr(int_BusinessStatus), "Old BusinessStatus : " & CStr(int_BusinessStatus), CStr(BusinessStatus), "New BusinessStatus : " & CStr(BusinessStatus), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If CStr(intNoOfEmployees) <> CStr(NoOfEmployees) Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "NoOfEmployees", CStr(intNoOfEmployees), "Old NoOfEmployees : " & CStr(intNoOfEmployees), CStr(NoOfEmployees), "New NoOfEmployees : " & CStr(NoOfEmployees), AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_CompanyAddressPostalCode <> CompanyAddressPostalCode Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "CompanyAddressPostalCode", str_CompanyAddressPostalCode, "Old CompanyAddressPostalCode : " & str_CompanyAddressPostalCode, CompanyAddressPostalCode, "New CompanyAddressPostalCode : " & CompanyAddressPostalCode, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
                 If str_AdditionalInformation <> AdditionalInformation Then
                     bDataChanged = True
-                    'C 1630 check and record chnages in DB
+                    'check and record chnages in DB
                     bhistory.AddChanges(shIndex, iBatchID, "CIBILGapDataEntry", "AdditionalInformation", str_AdditionalInformation, "Old AdditionalInformation : " & str_AdditionalInformation, AdditionalInformation, "New AdditionalInformation : " & AdditionalInformation, AcNo, 0, dEff, 0, 0, 0, 0, DBNull.Value, AcNo, 0, Val(CStr(shChangeauth)), Nothing)
                 End If
 
