@@ -94,7 +94,7 @@ Partial Public Class bFDInterest
             mvarIsForApplication = Value
         End Set
     End Property
-    ' TDS calculation for projection while TD opening this flag has been added. ' 20100225-01
+    ' TDS calculation for projection while TD opening this flag has been added.
     Private mvarIsForTDSProjection As Boolean
 
     Public Property IsForTDSProjection() As Boolean
@@ -376,7 +376,7 @@ Partial Public Class bFDInterest
                                 ' scheme in this branch is listed.
                                 If mvarFromAc = 0 And mvarToAc = 0 Then
                                     rsCurAc = objAcs.GetListByAcType(TmpFrAcType, TmpFrAcType, tmpFrBrnch, tmpFrBrnch, 0, 0, CurCode)
-                                ElseIf IsForTDSProjection Then '20100225-01
+                                ElseIf IsForTDSProjection Then
                                     rsCurAc = objAcs.GetListByAcTypeFordeposit(TmpFrAcType, TmpFrAcType, tmpFrBrnch, tmpFrBrnch, mvarFromAc, mvarToAc, CurCode, mvarFDIntFreq, mVarIsTDSRateDirect)
                                 Else
                                     ' Outside TDS projection the direct TDS rate flag is always
@@ -410,7 +410,7 @@ Partial Public Class bFDInterest
                                             If IsForProvision = True Then
                                                 CalcProvForAc(rsCurAc.Rows(i).Item(0))
                                             Else
-                                                If IsForTDSProjection = True Then '20100225-01
+                                                If IsForTDSProjection = True Then
                                                     ' The second argument follows the direct TDS rate
                                                     ' flag only for projection; normal application
                                                     ' always passes True.
@@ -443,7 +443,7 @@ Partial Public Class bFDInterest
                                             If IsForProvision = True Then
                                                 CalcProvForAc(rsCurAc.Rows(i).Item(0))
                                             Else
-                                                If IsForTDSProjection = True Then '20100225-01
+                                                If IsForTDSProjection = True Then
                                                     If mVarIsTDSRateDirect = True Then
                                                         ApplyIntForAc(rsCurAc.Rows(i).Item(0), True, rsCurAc.Rows(i).Item("customernumber"), rsCurAc.Rows(i).Item("name"), rsCurAc.Rows(i))
                                                     Else
