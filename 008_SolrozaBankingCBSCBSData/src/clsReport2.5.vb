@@ -454,7 +454,7 @@ L1:
                         ' so both halves are sorted together. Multiple-pay-order runs group by
                         ' BatchAuto first.
                         If intMultipleType = 0 Then
-                            'Rem 19/09/2011 Sorting donot work properly hence "a.currencycode" is replaced with "currencycode" bug Id: 18637
+                            'Rem 19/09/2011 Sorting donot work properly hence "a.currencycode" is replaced with "currencycode"
                             mstrSql = mstrSql & " order by issuedt," & IIf(DBType = DataBaseTypeEnum.Oracle, "currencycode", "a.currencycode") & ", rembrcode,instrumentnumber "
                         Else
                             mstrSql = mstrSql & " order by BatchAuto," & IIf(DBType = DataBaseTypeEnum.Oracle, "currencycode", "a.currencycode") & ", rembrcode,instrumentnumber,issuedt "
