@@ -173,7 +173,7 @@ Partial Public Class ClsReport2
                         strSql.Append(" AccountMaster am,Accounts a,BranchMaster b,AccountType at ,Accountstatus ac ")
                         strSql.Append(" where m.acno = am.acno and m.acno = a.acno and am.acno = a.acno and a.actype = at.code ")
                         strSql.Append(" and m.crdr < 4 and " & GetIsNullForSQL() & "(m.Status,0) = 0 and m.Authorised = 1  ")
-                        'code added for ticket id=7441, if account is closed,suspense account is not display.
+                        'if account is closed,suspense account is not display.
                         strSql.Append(" and m.acno between " & stAcno & " and " & EnAcno & " ")
                         strSql.Append(" and m.type < 26 and (" & GetIsNullForSQL() & "(a.status,0)<>9 or (a.status = 9 and a.closingdate>='" & GetDateStringForSQL(stDate, False) & "'))   ")
                         strSql.Append(" and m.TrnDate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
@@ -310,7 +310,7 @@ Partial Public Class ClsReport2
                         strSql.Append(" and abs(am.clearBalance) >= " & stAmt & " and abs(am.clearbalance) <=" & EnAmt & " ")
                     End If
                     strSql.Append(" and m.acno between " & stAcno & " and " & EnAcno & " ")
-                    'code added for ticket id=7441, if account is closed,suspense account is not display.
+                    'if account is closed,suspense account is not display.
                     strSql.Append(" and m.type < 26 and (" & GetIsNullForSQL() & "(a.status,0)<>9 or (a.status = 9 and a.closingdate>='" & GetDateStringForSQL(stDate, False) & "'))   ")
                     strSql.Append(" and m.TrnDate between '" & GetDateStringForSQL(stDate, False) & "' and '" & GetDateStringForSQL(EnDate, False) & "' ")
                     strSql.Append("  " & NpaDateCriteria & "  ")
