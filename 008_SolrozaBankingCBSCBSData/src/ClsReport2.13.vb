@@ -54,7 +54,7 @@ Partial Public Class ClsReport2
                     GetDateStringForSQL(mWorkingDate, False) & "' "
                 End If
             End If
-            'Update Date- 06/28/2010- 14246-Insert missing Data for Security. Attention: 6409:DPower is not as per Security Value
+            'Update Date- 06/28/2010- Insert missing Data for Security. Attention: DPower is not as per Security Value
             If WithSec = 1 Then
                 ' WithSec = 1 compares against drawing power, and any other value compares against
                 ' stock power (stock value less the frozen amount). NULL counts as 0. The flag is
