@@ -35,7 +35,6 @@ Partial Public Class clsReport4
         Dim strSubsql As String
 
         Try
-            'AL-2582
             If c.GetReport(13405, EnumClass.RptFileTypeEnum.Detail, True) Then
 
                 ' SecurityNature.code BETWEEN in the WHERE drops any disbursement whose account
@@ -228,7 +227,6 @@ Partial Public Class clsReport4
         Dim c As New clsCallReport
 
         Try
-            'AL-2591
             If c.GetReport(9176, EnumClass.RptFileTypeEnum.Summary, True) Then
                 If Type = 0 Then
                     ' RIGHT OUTER JOIN keeps LimitAccount rows with no matching account.
