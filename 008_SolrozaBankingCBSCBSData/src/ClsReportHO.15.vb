@@ -58,7 +58,6 @@ Partial Public Class ClsReportHO
         Dim i As Integer
         Dim Report As New clsCallReport
 
-        ' @001 Added Start
         Try
             rstemp.Columns.Add("RecordNo", GetType(Integer))
             rstemp.Columns.Add("RecordDetail", GetType(String))
@@ -74,7 +73,6 @@ Partial Public Class ClsReportHO
 
             If Not IsNothing(dtReport) Then
                 With dtReport
-                    ' @001 Added End
                     lineSp = 0
                     For Each mpara In dtReport.Rows
                         lineSp = 0
@@ -157,10 +155,8 @@ Partial Public Class ClsReportHO
 
 
 
-            ' @001 Added Start
 CloseLine:
             Exit Function
-            ' @001 Added End
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ShowRemit", g_modName, True)
