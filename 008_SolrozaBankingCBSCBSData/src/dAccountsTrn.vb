@@ -697,7 +697,7 @@ LoadBalances:
                     End If
                 End If
             End If
-            ''Bug id: 22793 Opening balance is 0 for BMA in empty CSV print
+            ''Opening balance is 0 for BMA in empty CSV print
             ''THIS CODE REQUIRED ONLY FOR BMA
             If intBaseType = 5 And BankNature = 14 Then
                 ' This deduction runs after either balance source, the OpeningBalance fallback
@@ -705,7 +705,7 @@ LoadBalances:
                 crRetOpeningBal = crRetOpeningBal - oBalances.GetTrnForBalforBMA(dblAcNo, DtFrom, 5)
             End If
 
-            'Bug Id :23522 Opening Balance for Deposit account (RD, FD) in Pigmy and shg modules must be 0 when printing Saving F12 for RD, FD created after start date
+            'Opening Balance for Deposit account (RD, FD) in Pigmy and shg modules must be 0 when printing Saving F12 for RD, FD created after start date
             If (intBaseType = 6 And BankNature = 11 And depositNo > 0) AndAlso Not IsNothing(oBalances.GetOverDueDate(dblAcNo, depositNo)) AndAlso Not IsDBNull(oBalances.GetOverDueDate(dblAcNo, depositNo)) AndAlso oBalances.GetOverDueDate(dblAcNo, depositNo) < DtFrom Then
                 crRetOpeningBal = 0
             End If
