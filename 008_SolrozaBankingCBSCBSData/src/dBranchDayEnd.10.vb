@@ -166,7 +166,6 @@ Partial Public Class dBranchDayEnd
                     strPLAcType = " M.AcType=1 "
                     strOtherAcType = " M.AcType>1 "
                 End If
-                '30345
                 Dim isSDCB As Boolean = False
                 Dim strConsoleBal As String = ""
                 Dim strConsoleGrp As String = ""
