@@ -304,7 +304,6 @@ skipHOAccounts:
                 pobjDB.dlyParticulars = lstrParticulars
             End If
             If IsdifferentBranch Then
-                'Bug 3223
                 ''''''''''''''''''''''''''''''''''''''''''''''
                 ' Insert the transaction into accounting trn
                 ''''''''''''''''''''''''''''''''''''''''''''''
@@ -322,7 +321,6 @@ skipHOAccounts:
                 pobjDB.dlySystemGenerated = EnumClass.YesNoEnum.Yes
                 pobjDB.dlyValueDate = pobjDB.TrnDate
                 pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
-                'Bug 9196
                 If lint16crdr < 4 Then
                     ' Codes below 4 and codes of 4 and up are handled as opposite sides
                     ' throughout. This account-branch HO leg is Credit_Cr for codes below 4 and
@@ -332,12 +330,11 @@ skipHOAccounts:
                 Else
                     pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                 End If
-                'Bug 10942
                 pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
                 pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                 pobjDB.dlyTransactionCode = pobjDB.BranchCode
                 pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
-                pobjDB.dlyChequeNo = 0 'bug id 8615
+                pobjDB.dlyChequeNo = 0
                 pobjDB.dlyDepositNumber = 0
                 pobjDB.dlyStatus = EnumClass.StatusTypeEnum.Normal
                 pobjDB.dlyAuthorised = EnumClass.YesNoEnum.Yes
@@ -585,7 +582,6 @@ skipcontra1:
                     pobjDB.dlyValueDate = pobjDB.TrnDate
                     pobjDB.dlyTrnType = EnumClass.TransactionTypeEnum.BranchTrans
                     If lint16crdr < 4 Then
-                        'Bug 3224
                         pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     Else
@@ -593,7 +589,6 @@ skipcontra1:
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(pobjDB.ATMAccountNumber)
                     End If
                     pobjDB.dlyVoucherType = EnumClass.VoucherTypesEnum.ContraVoucher
-                    'Bug 5514 09012004
                     pobjDB.dlyVoucherTakenFrom = lint16VoucherTakenFrom
                     pobjDB.dlyTransactionCode = pobjDB.BranchCode
                     pobjDB.dlyChequeDate = pobjDB.dlyTrnDate
@@ -640,7 +635,6 @@ skipcontra1:
                     End If
                     pobjDB.dlyFundsTrf = EnumClass.YesNoEnum.No
                     If lint16crdr < 4 Then
-                        'Bug 3224
                         pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Credit
                         pobjDB.dlyParticulars = lstrParticulars & "-" & CStr(ldblAcno)
                     Else
@@ -837,7 +831,7 @@ skipcontra:
                 ElseIf lint16crdr = EnumClass.TransactionNatureEnum.Credit Then
                     pobjDB.dlyCrDr = EnumClass.TransactionNatureEnum.Debit
                 End If
-                pobjDB.dlyTrnAmount = pobjDB.dlyTrnAmount 'Bug 2850
+                pobjDB.dlyTrnAmount = pobjDB.dlyTrnAmount
                 ' Codes 3 and 6 keep the customer voucher's scroll id and the caller's trn type.
                 ' Every other code is posted with trn type 1 and scroll id 0.
                 If (lint16crdr = 3 Or lint16crdr = 6) Then
