@@ -1406,7 +1406,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "GetTransferACType", gModuleName, True)
         End Try
     End Function
-    '2654
     Public Function GetSIDebitAcNo(ByVal AcNo As Long, ByVal DepositNo As Integer) As Long
 
         Dim DebitAcno As Long = 0
@@ -1424,7 +1423,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "GetSIDebitAcNo", gModuleName, True)
         End Try
     End Function
-    ' GEN2048
     Public Function GetDataForInterestDisplay(ByVal pAcNo As Long, ByVal pDepositNo As Integer) As DataTable
         Dim pstr As String
         Dim pDt As DataTable
@@ -1471,7 +1469,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "GetTotalIntAppliedInAcNo", gModuleName, True)
         End Try
     End Function
-    '4192 
     Public Function GetValidDataForTDS(ByVal pAcno As Long, Optional ByVal pBranchCode As Integer = 0, Optional ByVal blnCalTDS As Boolean = False, Optional lngCustNumber As Long = 0) As DataTable
         Dim pDt As DataTable
         Dim pStr As String
@@ -1529,7 +1526,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "DenominationNotEntered", gModuleName, True)
         End Try
     End Function
-    'mantis id 6342
     Public Function GetDepositListForFDODRateChange(ByVal mWorkingDate As Date, Optional ByVal mDoNotCheckMaturityDate As Boolean = False, Optional ByVal mAcno As Double = 0, Optional ByVal mDepno As Integer = 0) As DataTable
         Dim pStrSql As String
         Dim pDt As DataTable
@@ -1602,7 +1598,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "DepositqueryDetailsForEVBEFEN", gModuleName, True)
         End Try
     End Function
-    'Mantis 11125
     Public Function RevertFiscalForPartWithdrawalInt(ByVal pAcno As Double, ByVal pDepNo As Integer, pFiscalAmount As Decimal) As Boolean
 
         Try
@@ -1755,7 +1750,7 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "GetList", gModuleName, True)
         End Try
     End Function
-    'Mantis 7050: This function returns FD with CustNo. and given scheme nature
+    'This function returns FD with CustNo. and given scheme nature
     Public Function GetListByCustNoAndSchemeWise(ByVal lgCustNo As Integer, ByVal bytSchme As Enums.EnumClass.TDNatureEnum, Optional ByRef pCurrency As String = "") As DataTable
         Try
 
@@ -1802,7 +1797,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "getListForTaxQueryByAcno", gModuleName, True)
         End Try
     End Function
-    'mantis 7821
     Public Function MarkLienDeposit(ByVal dblAcno As Double, ByVal intDepositNumber As Integer) As Boolean
         Dim pstr As String
         Try
@@ -1815,7 +1809,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "getListForTaxQueryByAcno", gModuleName, True)
         End Try
     End Function
-    'mantis id 6839 
     Public Function getListNewDepositByDate(ByVal dtDepsositDate As Date) As DataTable
         Dim pstr As String
         Try
@@ -1842,7 +1835,6 @@ GetIsNullForSQL() & "(PeriodDays,0) as PeriodDays,MaturityDate,MaturityAmount,De
             Throw LANVOVEXError(ex, "removefromFDIntPaySchedule", gModuleName, True)
         End Try
     End Sub
-    ''4445
     Public Function CreateUnionForTrn(ByVal mFromDate As Date, ByVal mToDate As Date, ByVal mBranchcode As Integer, ByVal strTmpTableName As String, ByVal mcheckBrPara As Boolean) As Boolean
         Dim strSQL As String
         Dim mMonth As String
