@@ -23,7 +23,6 @@ Public Class dSecurityDetails
         Dim sSql As String
         Dim sTable As String
         Try
-            ' Added 19 Oct 2007 for Issue No:530
             If IsNothing(IsNewCustSecLine) = True Then
                 bIsNewCustomer = False
             Else
@@ -31,15 +30,12 @@ Public Class dSecurityDetails
                 bIsNewCustomer = IsNewCustSecLine
             End If
             sTable = TableName
-            ' Added 20 Oct 2007 for Issue No:532
             If IsDummy = True Then sTable = "SecurityDetailsEntry"
             If IsNothing(sQuery) = True Then
                 sWhere = " acno=" & Acno_CustNo & " and limitno=" & LimitNo_SecId
-                ' Added 19 Oct 2007 for Issue No:530
                 If IsNothing(blnByCustNo) = False Then
                     ' Passing blnByCustNo as False keeps the account and limit key.
                     If blnByCustNo = True Then
-                        ' Modified 19 Oct 2007 for Issue No:530
                         If bIsNewCustomer = True Then
                             sRel = " code="
                         Else
@@ -73,7 +69,6 @@ Public Class dSecurityDetails
         Dim bIsNewCustomer As Boolean
         Dim sTable As String
         Try
-            ' Added 19 Oct 2007 for Issue No:530
             If IsNothing(IsNewCustSecLine) = True Then
                 bIsNewCustomer = False
             Else
@@ -81,15 +76,12 @@ Public Class dSecurityDetails
             End If
 
             sTable = "securitydetails"
-            ' Added 20 Oct 2007 for Issue No:532
             If IsDummy = True Then sTable = "securitydetailsentry"
 
             If IsNothing(sQuery) = True Then
                 sWhere = " acno=" & Acno_CustNo & " and limitno=" & LimitNo_SecId
-                ' Added 19 Oct 2007 for Issue No:530
                 If IsNothing(blnByCustNo) = False Then
                     If blnByCustNo = True Then
-                        ' Modified 19 Oct 2007 for Issue No:530
                         If bIsNewCustomer = True Then
                             sRel = " code="
                         Else
