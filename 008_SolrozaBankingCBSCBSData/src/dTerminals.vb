@@ -17,7 +17,6 @@ Public Class dTerminals
 		Try
 
             If IsNothing(sQuery) Then
-                'begin PSP #15967
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     If blnForInsert = True Then
                         sSQL = "select " & dbHelper.GetFieldNames(TableName) & " from terminals where code = " & TerminalID & "  and rownum=1 order by code"
@@ -31,7 +30,6 @@ Public Class dTerminals
                         sSQL = "select top 1 " & dbHelper.GetFieldNames(TableName) & " from terminals where code = " & TerminalID & " and isnull(status,0) <> 9  order by code"
                     End If
                 End If
-                'End PSP #15967
             Else
 
                 sSQL = CStr(sQuery)
@@ -482,7 +480,6 @@ Public Class dTerminals
 
             intCountAfter = ExecuteScalar("select count(*) from terminals", True)
 
-            'Alter PSP#12374
             If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                 strSelect = "insert into terminalbackupdtl values((select sysdate from dual)," & intCountAfter & "," & intCountBfr & "," & intOpr & ",'" & Replace(strSelect, "'", "''") & "')"
             Else
