@@ -48,7 +48,7 @@ Partial Public Class dTrialBalance
             End If
             vBankNature = GetBankNature()
             lngSrNo = 0
-            'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+            'Changes to implement Menu Item TBCR for Fenvelor Bank
             'Append a random suffix to the Table name, so that Multiple Instances can be run
             strTableName = TableName & Guid.NewGuid().ToString("N").Substring(0, 8)
             ' This defaults to the working date, but the table and rate choices below compare
@@ -73,7 +73,7 @@ Partial Public Class dTrialBalance
                     strOpt = " and a.AcType in (1,2) and A.AcNo not in (Select GLAccountNumber from AccountType where Code=2 and GLAccountNumber>0) "
                 ' Same filter as option 1. Option 4 also turns on the opening-balance adjustment
                 ' and the extra group columns further down.
-                Case 4  'gl selection (CBS-442)
+                Case 4  'gl selection
                     strOpt = " and a.AcType in (1,2) and A.AcNo not in (Select GLAccountNumber from AccountType where Code=2 and GLAccountNumber>0) "
                 Case 2  'bs selection
                     strOpt = " and a.AcType=1 "
@@ -81,12 +81,12 @@ Partial Public Class dTrialBalance
                     strOpt = " and a.AcType=2 "
             End Select
 
-            'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank - 
+            'Changes to implement Menu Item TBCR for Fenvelor Bank - 
             '2. System fail to retrieve monthly data from 1/1/2010 to 31/12/2010
 
-            'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank - 
+            'Changes to implement Menu Item TBCR for Fenvelor Bank - 
             '3. System fail to retrieve monthly data from 1/1/2010 to 31/12/2011 for certain missing days due to holidays
-            'Integrated the functionality of CBS-226 and Enhanced for SQL SERVER as well
+            'Enhanced for SQL SERVER as well
             'Use the following tables for TrialBalance data retrieval
             '   BRANCHGLPL - for Branch wise Accounts.
             '   GLPL - for Head Office Accounts
@@ -98,7 +98,7 @@ Partial Public Class dTrialBalance
                     'Head Office GLPL Accounts
                     'Get from GLPL, Since Balances are updated daily
                     tblfrom = "GLPL"
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         ' Example: a pDate in 2010 gives GLPL2010. If that table is missing, the
@@ -128,7 +128,7 @@ Partial Public Class dTrialBalance
                     'Specific Branch GLPL Accounts
                     'Get from GLPL, Since Balances are updated daily
                     tblfrom = "BranchGLPL"
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         tblfrom = "BranchGLPL" & pDate.ToString("yyyy")
@@ -155,7 +155,7 @@ Partial Public Class dTrialBalance
                     'All Branch GLPL Accounts
                     'Get from GLPL, Since Balances are updated daily
                     tblfrom = "BranchGLPL"
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         tblfrom = "BranchGLPL" & pDate.ToString("yyyy")
@@ -201,7 +201,7 @@ Partial Public Class dTrialBalance
                 If IsNothing(pBranchCode) And pBankingMethid = 2 Then
                     'Head Office GLPL Accounts
                     If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
-                        'CBS-239 To Resolve ORA-00972 error
+                        'To Resolve ORA-00972 error
                         strSQL = "Create Table  " & strTableName & " AS " & _
                             "Select bg.descr as Subgroupdesc , cast(0 as Number(19,4)) as NotRate, a.Actype, a.Name, a.currencycode, G.BranchCode, G.Acno, " & _
                             " NVL(G.ContraAcno,0) as ContraAcno, " & _
@@ -222,7 +222,7 @@ Partial Public Class dTrialBalance
                             " and b.trndate = '" & GetDateStringForSQL(pDate, False) & "' "
                     End If
 
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         'Append to PLGL Balance found in the specific year.
@@ -284,7 +284,7 @@ Partial Public Class dTrialBalance
                             " and IsNull(a.status,0) <> 9 and g.BranchCode = " & CLng(pBranchCode) & " and b.trndate = '" & GetDateStringForSQL(pDate, False) & "' " & " and b.branchcode = " & CLng(pBranchCode)
                     End If
 
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         'Append to PLGL Balance found in the specific year.
@@ -351,7 +351,7 @@ Partial Public Class dTrialBalance
                         strSQL = strSQL + " group by bg.descr,a.Actype,a.Name, a.currencycode, G.Acno,G.ContraAcno,G2.BalanceSheetType, G2.SubGroupAuto,G.OffsiteBalance"
                     End If
 
-                    'CBS-337: Changes to implement Menu Item TBCR for Fenvelor Bank
+                    'Changes to implement Menu Item TBCR for Fenvelor Bank
                     'Include Balances before the First day of the first year of the specified year - e.g. 2010
                     If blnBalanceBeforePLInit Then
                         'Append to PLGL Balance found in the specific year.
@@ -408,7 +408,7 @@ Partial Public Class dTrialBalance
                 Else
                     strDumyTableName = "#TrialBalCurr" & Now.ToString("ddMMyyhhmmss")
                 End If
-                'CBS-414 Append Opening Balance at the given year beginning and remove Nature effect of Closing Balance
+                'Append Opening Balance at the given year beginning and remove Nature effect of Closing Balance
                 If DBType = EnumClass.DataBaseTypeEnum.Oracle Then
                     ' opBal is filled only for AcType 2 rows. Other rows keep it null, and the
                     ' updates below treat null as 0.
@@ -449,7 +449,7 @@ Partial Public Class dTrialBalance
                     Call ExecuteQuery("update " & strTableName & " set rbal = isnull(rbal,0) - isnull(opbal,0) " & _
                                         " where AcType=2 and CurrencyCode in (Select CurrencyCode From " & strDumyTableName & ")", False, 180)
                 End If
-            End If 'CBS-414 chnges end here
+            End If
             'If console currency is specified by caller, then update rbalusd balance with the console currency exchange rate
             If Trim$(pConsoleCurrency) <> "" Then
                 ' rbalUSD is recomputed from rbal only here. Without a console currency it keeps
@@ -492,7 +492,7 @@ Partial Public Class dTrialBalance
                     lngTemp = 0
 
                     strND = "currency"
-                    'CBDV-01-2013: Get the Exchange Rate for the Day Ended Date (pDate).  DO not Use Current Exchange Rate
+                    'Get the Exchange Rate for the Day Ended Date (pDate).  DO not Use Current Exchange Rate
                     If pDate <> CDate(vrWorkingDate) Then
                         ' Copies that day's history rates into a session temporary table so the
                         ' joins below read one consistent set.
@@ -573,7 +573,6 @@ Partial Public Class dTrialBalance
             ' first.
             If vBankNature = 12 Then
                 'Order by AcNO instead of Currencycode,Acno
-                'CBS-916 2020-09-09
                 strOrder = " Order By AcNo "
             ElseIf pCurrencyCode = "" Then
                 'add index key to the result set table
@@ -584,7 +583,6 @@ Partial Public Class dTrialBalance
                 strOrder = " Order By indexkey,CurrencyCode,AcNo "
             Else
                 'Order by CurrencyCode,AcNo
-                'CBS-916 2020-09-09
                 strOrder = " Order By CurrencyCode,AcNo "
             End If
 
@@ -610,7 +608,7 @@ Partial Public Class dTrialBalance
             Throw LANVOVEXError(ex, "GetTrialBalanceForFenvelor", gModuleName, True)
 
         Finally
-            'CBS-663 remove the Trial Balance Table Creation
+            'remove the Trial Balance Table Creation
             If Not strTableName Is Nothing Then
                 ' Names starting with # are session temporary tables on SQL Server and go away
                 ' with the session, so only other names are dropped here.
