@@ -26,7 +26,7 @@ Partial Public Class bAccounts
                 ' GetRecord loads the account into this instance, and the AML check reads that
                 ' loaded state, so it must run first. Accounts that fail to load are skipped.
                 If Me.GetRecord(Row("AcNo"), Nothing, 0, 0.0F, True, True) Then
-                    ' PBI-11805 AML Violation
+                    ' AML Violation
                     'Saving Ac Opened on Previous Day with voucehr date as previous day
                     'FD and Reccuring Ac Matured on previous day
                     IsValidForAMLForDirectAc()
@@ -183,12 +183,12 @@ Partial Public Class bAccounts
         End Try
     End Function
 
-    ' Plain form: the AML rules are not in the code, so the loaded account always passes.
+    ' No AML rule is applied, so the loaded account always passes.
     Public Function IsValidForAML() As Boolean
         Return True
     End Function
 
-    ' Plain form, as IsValidForAML: no AML data is generated for the loaded account.
+    ' As IsValidForAML: no AML data is generated for the loaded account.
     Public Function IsValidForAMLForDirectAc() As Boolean
         Return True
     End Function
