@@ -5,7 +5,7 @@ Imports Solroza.Banking.CBS.CBSData
 ' CBSData rules that run without a database server.
 Public Class CBSDataTests
 
-    Private Shared Function Text(ByVal rpt As ReportDocument, ByVal sName As String) As String
+    Friend Shared Function Text(ByVal rpt As ReportDocument, ByVal sName As String) As String
         Return CType(rpt.ReportDefinition.ReportObjects(sName), TextObject).Text
     End Function
 
