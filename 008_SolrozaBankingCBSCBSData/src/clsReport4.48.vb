@@ -46,11 +46,14 @@ Partial Public Class clsReport4
 
                 ihmScheme = New Hashtable
 
+                ' The report date as dd-MMM-yyyy with English month names, for the scheme
+                ' balances below and the SQL Server period queries.
+                Dim strRepDate As String = CDate(strDate).ToString("dd-MMM-yyyy", usCulture)
 
                 For Each scheme In aScheme
                     ' Hashtable.Add raises an error if the same scheme code appears twice in
                     ' strScheme, even in forms like "5" and "05".
-                    ihmScheme.Add(Val(scheme), getTablePeriodWiseDeposit(CInt(Val(scheme)), CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US"))))
+                    ihmScheme.Add(Val(scheme), getTablePeriodWiseDeposit(CInt(Val(scheme)), strRepDate))
                 Next
                 ' Rewrites the scheme list as plain integers before it is placed inside IN
                 ' (...). For example, " 01, 5" becomes "1,5", and text that is not a number
@@ -101,10 +104,6 @@ Partial Public Class clsReport4
                 End If
 
                 strQuery = String.Empty
-
-                ' The SQL Server period queries below write the report date as dd-MMM-yyyy
-                ' with English month names.
-                Dim strRepDate As String = CDate(strDate).ToString("dd-MMM-yyyy", New Globalization.CultureInfo("EN-US"))
 
                 If (strMonthSlab <> "") Then
                     If DBType = EnumClass.DataBaseTypeEnum.SqlServer Then
