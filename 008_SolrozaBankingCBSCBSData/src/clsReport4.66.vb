@@ -113,7 +113,7 @@ Partial Public Class clsReport4
                     "case when " & GetIsNullForSQL() & "(t.borroweractype,0) <> 0 then t.glaccountnumber when " & GetIsNullForSQL() & "(t.isborrowertype,0) = 1 then t.glaccountnumber else m.acno end as acno, " & _
                     " " & GetIsNullForSQL() & "(c.IsBorrowingTrn,0) as IsBorrowingTrn ,c.crdr as cfacrdr,m.Crdr as mCrdr,m.auto,m.ValueDate as AsOnDate,m.trndate as transferdate,m.amount,m.particulars, " & _
                       " (SElect  Substring(p.OldAcNo,1,charindex('-',p.OldAcNo)-1)   from AccountMapping p    where p.acno = m.acno )   as FieldAcType    " & _
-                   "from " & IIf(mTrnDate = mworkingdate, "dailytransactions", GetTrnMonthTableName(mTrnDate, True)) & " m left outer join cfatransactions c on c.tdbatchnumber = m.tdbatchnumber and m.trndate = c.trndate" & _
+                   "from " & If(mTrnDate = mworkingdate, "dailytransactions", GetTrnMonthTableName(mTrnDate, True)) & " m left outer join cfatransactions c on c.tdbatchnumber = m.tdbatchnumber and m.trndate = c.trndate" & _
                     " and c.dailyauto=m.auto " & _
                     " ,accounttype t ,accounts a " & _
                     "where a.acno =m.acno and  m.actype = t.code And m.tdbatchnumber = " & mTDBatchNo & " " & _
