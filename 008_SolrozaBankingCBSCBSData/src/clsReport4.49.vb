@@ -61,15 +61,7 @@ Partial Public Class clsReport4
             ' Finally runs on Exit Function as well as on an error.
             tb1 = Nothing 'Blank values are initialized
             objHeader = Nothing
-            If TDFallBack Is Nothing AndAlso Not objReplib1.m_Report Is Nothing Then
-                Try
-                    objReplib1.m_Report.Close() 'report close
-                Catch ex As Exception
-
-                End Try
-                objReplib1.m_Report.Dispose() 'report disposed
-                objReplib1.m_Report = Nothing
-            End If
+            If TDFallBack Is Nothing Then ReleaseReport(objReplib1)
         End Try 'try end
     End Function 'function end
     ''' <summary>
@@ -160,17 +152,24 @@ Partial Public Class clsReport4
         Finally 'finally block
             tb1 = Nothing 'table set to NULL
             objHeader = Nothing
-            If SecurityInsurance Is Nothing AndAlso Not objReplib1.m_Report Is Nothing Then
-                Try
-                    objReplib1.m_Report.Close() 'report close
-                Catch ex As Exception
-
-                End Try
-                objReplib1.m_Report.Dispose() 'report disposed
-                objReplib1.m_Report = Nothing
-            End If
+            If SecurityInsurance Is Nothing Then ReleaseReport(objReplib1)
         End Try 'try block end here
     End Function 'function end here
+
+    ''' <summary>
+    ''' Releases the document of a report that is not handed back: Dispose runs even if Close fails,
+    ''' and m_Report is cleared so the disposed document is not handed out again.
+    ''' </summary>
+    Private Sub ReleaseReport(ByVal objReport As clsCallReport)
+        If objReport.m_Report Is Nothing Then Exit Sub
+        Try
+            objReport.m_Report.Close()
+        Catch ex As Exception
+
+        End Try
+        objReport.m_Report.Dispose()
+        objReport.m_Report = Nothing
+    End Sub
 
     ''' <summary>
     ''' mintExceptionRep 11 gives inward cheque returns and any other value gives outward returns.
