@@ -159,7 +159,7 @@ Partial Public Class clsReport5
             ' The prior-year balances of pBrCode, joined as x on the working-date paths: each
             ' account's latest Balances row on or before curDate (with bDate empty, the cutoff
             ' is curDate). On the head-office paths pBrCode is HOBRANCHCODE.
-            Dim prevBalances As String = "(Select b1.Acno, b1.ClosingBalance From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim) & ") And b1.BranchCode = " & pBrCode & ")"
+            Dim prevBalances As String = LatestBalancesSql(IIf(bDate.Trim.Length = 0, "'" & GetDateStringForSQL(curDate) & "'", bDate.Trim), pBrCode)
             ' Only the P&L with report option 3 uses template 10296 and the schedule grouping
             ' columns. Every other combination uses template 10115.
             If pGLPL = 2 AndAlso mReportOption = 3 Then
@@ -559,6 +559,12 @@ Partial Public Class clsReport5
                     cnClose()
             End Select
         End Try
+    End Function
+
+    ' A derived table of each account's latest Balances row of branch pBranchCode on or before
+    ' pCutoff (SQL text: a quoted date or an expression), with its Acno and ClosingBalance.
+    Private Function LatestBalancesSql(ByVal pCutoff As String, ByVal pBranchCode As Integer) As String
+        Return "(Select b1.Acno, b1.ClosingBalance From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & pCutoff & ") And b1.BranchCode = " & pBranchCode & ")"
     End Function
 
 

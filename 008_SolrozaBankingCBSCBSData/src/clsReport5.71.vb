@@ -228,10 +228,10 @@ Partial Public Class clsReport5
                             ' Max(TrnDate) is taken per account and branch. An account with no row
                             ' on or before that day gets a null,
                             ' which GetIsNullForSQL turns into 0.
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c2 on a.acno = c2.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c3 on a.acno = c3.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c4 on a.acno = c4.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") c5 on a.acno = c5.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn2, False) & "'", HOBRANCHCODE) & " c2 on a.acno = c2.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn3, False) & "'", HOBRANCHCODE) & " c3 on a.acno = c3.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn4, False) & "'", HOBRANCHCODE) & " c4 on a.acno = c4.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColomn5, False) & "'", HOBRANCHCODE) & " c5 on a.acno = c5.acno ")
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & HOBRANCHCODE & " ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             ' ProfitLoss reads balance sheet types 1, 2 and 5, and anything else
@@ -271,10 +271,10 @@ Partial Public Class clsReport5
                             ' balance.
                             sSQL.Append("(Select  FinalGroupCode, SubGroupCode, g.Acno, Name, g.closingbalance as ClearBalance,c2.closingbalance column2,c3.closingbalance column3,c4.closingbalance column4,c5.closingbalance column5 From ")
                             sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a  ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn2, False) & "') And b1.BranchCode = " & pBrCode & ") c2 on c2.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn3, False) & "') And b1.BranchCode = " & pBrCode & ") c3 on c3.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColumn4, False) & "') And b1.BranchCode = " & pBrCode & ") c4 on c4.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.Branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtmColomn5, False) & "') And b1.BranchCode = " & pBrCode & ") c5 on c5.acno = a.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn2, False) & "'", pBrCode) & " c2 on c2.acno = a.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn3, False) & "'", pBrCode) & " c3 on c3.acno = a.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColumn4, False) & "'", pBrCode) & " c4 on c4.acno = a.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtmColomn5, False) & "'", pBrCode) & " c5 on c5.acno = a.acno ")
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & pBrCode & " ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
@@ -387,8 +387,8 @@ Partial Public Class clsReport5
                             ' strTripleColumnDate stays empty throughout this method, so this
                             ' subquery always reads balances at dtPrYearDate. The result lands in
                             ' ClosingBalance, which is the previous-year column.
-                            sSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join (Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And b1.BranchCode = " & HOBRANCHCODE & ") x on a.acno = x.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.BranchCode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And b1.BranchCode = " & HOBRANCHCODE & ") au on a.acno = au.acno ")
+                            sSQL.Append(" glheadfinalmapping d, GLPL g, accounts a left outer join " & LatestBalancesSql(IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim), HOBRANCHCODE) & " x on a.acno = x.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtAuditedDate, False) & "'", HOBRANCHCODE) & " au on a.acno = au.acno ")
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno  and g.BranchCode = " & HOBRANCHCODE & "  ) d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ")")
@@ -418,8 +418,8 @@ Partial Public Class clsReport5
                             sSQL.Append("Left Outer join ")
 
                             sSQL.Append("(Select x.ClosingBalance , FinalGroupCode, SubGroupCode, g.Acno, Name, g.closingbalance as ClearBalance,au.closingbalance auditedbalance From ")
-                            sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join (Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= " & IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim) & ") And b1.BranchCode = " & pBrCode & ") x on x.acno = a.acno ")
-                            sSQL.Append(" left outer join (Select b1.Acno, b1.ClosingBalance,b1.branchcode From Balances b1 where b1.TrnDate = (Select Max(b2.TrnDate) From Balances b2 where b2.Acno = b1.Acno And b2.BranchCode = b1.BranchCode And b2.trndate <= '" & GetDateStringForSQL(dtAuditedDate, False) & "') And b1.BranchCode = " & pBrCode & ") au on au.acno = a.acno ")
+                            sSQL.Append(" glheadfinalmapping d, BranchGLPL g, accounts a left outer join " & LatestBalancesSql(IIf(strTripleColumnDate.Trim.Length = 0, "'" & GetDateStringForSQL(dtPrYearDate, False) & "'", strTripleColumnDate.Trim), pBrCode) & " x on x.acno = a.acno ")
+                            sSQL.Append(" left outer join " & LatestBalancesSql("'" & GetDateStringForSQL(dtAuditedDate, False) & "'", pBrCode) & " au on au.acno = a.acno ")
                             sSQL.Append(" where d.glacno = g.acno and g.acno = a.acno and g.BranchCode = " & pBrCode & ") d ")
                             sSQL.Append(" on d.finalgroupcode = c.finalgroupcode and c.subgroupcode = d.subgroupcode ")
                             sSQL.Append(" where BalanceSheettype in (" & IIf(pGLPL = EnumClass.Statement.ProfitLoss, "1,2,5", "3,4") & ") ")
