@@ -280,6 +280,9 @@ Partial Public Class clsReport5
             ' The account range is applied unless both ends are 0, which means all
             ' accounts, as in the earlier filters.
             Dim sSqlAcnoWhere As String = If(stAcno = 0 And EnAcno = 0, " where 1 = 1 ", " where m.acno between " & stAcno & " and " & EnAcno & " ")
+            ' The name and address columns after Pan: base types 1 and 2 take the branch's address
+            ' through sSqlRemarks, the others the joined customer's columns.
+            Dim sSqlNameAddress As String = " ,   a.Name  ," & IIf(pBaseType = 1 Or pBaseType = 2, sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")
 
             Select Case DBType
                 Case EnumClass.DataBaseTypeEnum.ORACLE
@@ -290,7 +293,7 @@ Partial Public Class clsReport5
                     sSql1.Append(" create table " & sSqlTmp & " as select " & " m.currencycode, ' ' as TrnDate , m.acno , 0 as crdr, ")
                     ' For base types 1 and 2 Pan is a blank literal (Oracle refuses a created column
                     ' from ''); otherwise it comes from the joined customer.
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " ' ' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " ' ' Pan", " pan")) & sSqlNameAddress)
 
                     ' On Oracle, transfer legs (crdr 3 and 6) count only when VoucherTakenFrom is
                     ' 13.
@@ -312,7 +315,7 @@ Partial Public Class clsReport5
 
                 Case Else
                     sSql1.Append(" select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & sSqlNameAddress)
 
                     sSql1.Append(" (case when m.crdr = 1 then m.Amount else 0 end) as Deposit,")
                     sSql1.Append(" (case when m.crdr = 4 then m.Amount else 0 end ) as WithDrawn , a.openingdate ")
@@ -333,7 +336,7 @@ Partial Public Class clsReport5
                     sSql1.Append(" and (" & GetIsNullForSQL() & "(a.status,0) <> 9  or a.closingdate>='" & GetDateStringForSQL(EnDate, False) & "') and m.acno = a.acno  and m.actype = a.actype ")
                     sSql1.Append(sSqlAc + sSqlCond)
                     sSql1.Append(" union all select " & " m.currencycode, '' as TrnDate , m.acno , 0 as crdr, ")
-                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & " ,   a.Name  ," & (IIf((pBaseType = 1 Or pBaseType = 2), sSqlRemarks, "ResAddress1,ResAddress2,ResAddress3" & sSqlcr & ",")))
+                    sSql1.Append((IIf((pBaseType = 1 Or pBaseType = 2), " '' Pan", " pan")) & sSqlNameAddress)
                     ' Transfer legs count only if their TrnDate and TDBatchNumber batch also holds
                     ' a crdr 1 or 4 entry, which is what the m2 join enforces. Their side is then
                     ' taken from crdr: 3 or below is a deposit, 4 or above a withdrawal.
