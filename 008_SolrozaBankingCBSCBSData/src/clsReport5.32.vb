@@ -1578,20 +1578,17 @@ Partial Public Class clsReport5
 
                 End Select
 
-                ' The account list is appended after the final filter and before ORDER BY. Alias a
-                ' matches A, since unquoted identifiers ignore case.
-                Dim vOrderAt As Integer = -1
-                If intCredit = 1 AndAlso intOptDaily = 1 Then vOrderAt = mSql.ToString.LastIndexOf(" Order By ")
-                If pIsForZALDEVIA = True Then
-                    If pZALDEVIAAcno.Trim <> "" Then
-                        If vOrderAt >= 0 Then
-                            mSql.Insert(vOrderAt, " and a.acno in (" & pZALDEVIAAcno.ToString & ")")
-                        Else
-                            mSql.Append(" and a.acno in (" & pZALDEVIAAcno.ToString & ")")
-                        End If
-                    End If
+                ' The account list is put after the final filter and before ORDER BY. Alias a
+                ' matches A, since unquoted identifiers ignore case. Only the daily credit queries
+                ' end with an Order By of their own; the others get one here.
+                Dim vOrderAt As Integer = mSql.ToString.LastIndexOf(" Order By ")
+                If vOrderAt < 0 Then
+                    vOrderAt = mSql.Length
+                    mSql.Append(" order by a.acno,trndate ")
                 End If
-                If vOrderAt < 0 Then mSql.Append(" order by a.acno,trndate ")
+                If pIsForZALDEVIA = True Then
+                    If pZALDEVIAAcno.Trim <> "" Then mSql.Insert(vOrderAt, " and a.acno in (" & pZALDEVIAAcno.ToString & ")")
+                End If
             End If
 
             ' The log entry carries the report title and the final SQL text.
