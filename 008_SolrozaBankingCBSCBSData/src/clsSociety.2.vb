@@ -271,74 +271,70 @@ Partial Public Class clsSociety
 
 
             If rptHO.GetReport(11001, RptFileTypeEnum.ctRPT, True) = True Then
-                Try
-                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("bankbrname"), TextObject).Text = gStrRepHeader
-                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("text12"), TextObject).Text = "Party Statement For The Period Of " + _
-                                                    mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
+                CType(rptHO.m_Report.ReportDefinition.ReportObjects("bankbrname"), TextObject).Text = gStrRepHeader
+                CType(rptHO.m_Report.ReportDefinition.ReportObjects("text12"), TextObject).Text = "Party Statement For The Period Of " + _
+                                                mFromDate.ToString("dd/MM/yyyy") & " To " & mToDate.ToString("dd/MM/yyyy")
 
-                    ' The header is filled from the society account itself, not from its
-                    ' members. A null statistic code is read as 0, and the left join keeps the
-                    ' account when it has no code row.
-                    rsMain = OpenDataTable("select A.AcType,A.Acno," & GetIsNullForSQL() & "(Ac.SubPurpose,0) as SubPurpose," & _
-                                                  "b.Name,b.Resaddress1,b.Resaddress2,b.Resaddress3,b.Rescity,b.Respin," & GetIsNullForSQL() & "(Ac.PrioritySector,0) as PrioritySector," & GetIsNullForSQL() & "(Ac.SubSector,0) as SubSector," & GetIsNullForSQL() & "(Ac.Purpose,0) as Purpose" & _
-                                                  " from Accounts a left outer join accountcodes ac on ac.acno = a.acno ,customer b" & _
-                                                  " where A.Customernumber=b.code and A.Acno=" & mAcno, "", True)
+                ' The header is filled from the society account itself, not from its
+                ' members. A null statistic code is read as 0, and the left join keeps the
+                ' account when it has no code row.
+                rsMain = OpenDataTable("select A.AcType,A.Acno," & GetIsNullForSQL() & "(Ac.SubPurpose,0) as SubPurpose," & _
+                                              "b.Name,b.Resaddress1,b.Resaddress2,b.Resaddress3,b.Rescity,b.Respin," & GetIsNullForSQL() & "(Ac.PrioritySector,0) as PrioritySector," & GetIsNullForSQL() & "(Ac.SubSector,0) as SubSector," & GetIsNullForSQL() & "(Ac.Purpose,0) as Purpose" & _
+                                              " from Accounts a left outer join accountcodes ac on ac.acno = a.acno ,customer b" & _
+                                              " where A.Customernumber=b.code and A.Acno=" & mAcno, "", True)
 
-                    If rsMain.Rows.Count > 0 Then
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSocAcNo"), TextObject).Text = rsMain.Rows(0).Item("Acno")
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text3"), TextObject).Text = rsMain.Rows(0).Item("Name")
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text4"), TextObject).Text = rsMain.Rows(0).Item("ResAddress1")
-                        ' The comma is added only when both address lines have text. Appending
-                        ' "" turns DBNull into an empty string, so "A" and "B" give "A,B",
-                        ' while "A" and null give "A".
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("text5"), TextObject).Text = rsMain.Rows(0).Item("ResAddress2") & "" & _
-                                                                                                        IIf(rsMain.Rows(0).Item("ResAddress2") & "" <> "" And _
-                                                                                                        rsMain.Rows(0).Item("ResAddress3") & "" <> "", ",", "") & rsMain.Rows(0).Item("ResAddress3") & ""
-                        ' The hyphen between city and PIN follows the same rule as the comma
-                        ' above: it appears only when both values are present.
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text6"), TextObject).Text = rsMain.Rows(0).Item("ResCity") & "" & _
-                                                                                            IIf(rsMain.Rows(0).Item("ResCity") & "" <> "" And rsMain.Rows(0).Item("ResPIN") & "" <> "", "-", "") & _
-                                                                                            rsMain.Rows(0).Item("ResPIN") & ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("PrioritySector"), dsStatistics(iEnumClass.spStatictics.spSector))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubSector"), dsStatistics(iEnumClass.spStatictics.SubSector))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("Purpose"), dsStatistics(iEnumClass.spStatictics.Purpose))
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubPurpose"), dsStatistics(iEnumClass.spStatictics.SubPurpose))
-                    Else
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSocAcNo"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text3"), TextObject).Text = "N/A"
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text4"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("text5"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text6"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = ""
-                        CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = ""
-                    End If
+                If rsMain.Rows.Count > 0 Then
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSocAcNo"), TextObject).Text = rsMain.Rows(0).Item("Acno")
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text3"), TextObject).Text = rsMain.Rows(0).Item("Name")
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text4"), TextObject).Text = rsMain.Rows(0).Item("ResAddress1")
+                    ' The comma is added only when both address lines have text. Appending
+                    ' "" turns DBNull into an empty string, so "A" and "B" give "A,B",
+                    ' while "A" and null give "A".
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("text5"), TextObject).Text = rsMain.Rows(0).Item("ResAddress2") & "" & _
+                                                                                                    IIf(rsMain.Rows(0).Item("ResAddress2") & "" <> "" And _
+                                                                                                    rsMain.Rows(0).Item("ResAddress3") & "" <> "", ",", "") & rsMain.Rows(0).Item("ResAddress3") & ""
+                    ' The hyphen between city and PIN follows the same rule as the comma
+                    ' above: it appears only when both values are present.
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text6"), TextObject).Text = rsMain.Rows(0).Item("ResCity") & "" & _
+                                                                                        IIf(rsMain.Rows(0).Item("ResCity") & "" <> "" And rsMain.Rows(0).Item("ResPIN") & "" <> "", "-", "") & _
+                                                                                        rsMain.Rows(0).Item("ResPIN") & ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("PrioritySector"), dsStatistics(iEnumClass.spStatictics.spSector))
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubSector"), dsStatistics(iEnumClass.spStatictics.SubSector))
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("Purpose"), dsStatistics(iEnumClass.spStatictics.Purpose))
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = GetStatisticDescr(rsMain.Rows(0).Item("SubPurpose"), dsStatistics(iEnumClass.spStatictics.SubPurpose))
+                Else
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSocAcNo"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text3"), TextObject).Text = "N/A"
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text4"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("text5"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("Text6"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSector"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtSubSect"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtPurpose"), TextObject).Text = ""
+                    CType(rptHO.m_Report.ReportDefinition.ReportObjects("txtsubPurp"), TextObject).Text = ""
+                End If
 
-                    ' Order 1 groups rows by member account with the member in the first
-                    ' column. Any other value groups by date and swaps the two columns.
-                    If mReportOrder = 1 Then
-                        rptHO.m_Report.DataDefinition.FormulaFields("GrpFld1").Text = "{Command.Acno}"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SupGrp1").Text = "False"
-                        rptHO.m_Report.DataDefinition.FormulaFields("FstCol").Text = "{Command.Acn}"
-                        rptHO.m_Report.DataDefinition.FormulaFields("FstColHd").Text = "'Member'"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SndCol").Text = "Date({Command.TransactionDate})"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SecColHd").Text = "'Date'"
-                    Else
-                        rptHO.m_Report.DataDefinition.FormulaFields("GrpFld1").Text = "{Command.TransactionDate}"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SupGrp1").Text = "True"
-                        rptHO.m_Report.DataDefinition.FormulaFields("FstCol").Text = "Date({Command.TransactionDate})"
-                        rptHO.m_Report.DataDefinition.FormulaFields("FstColHd").Text = "'Date'"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SndCol").Text = "{Command.Acn}"
-                        rptHO.m_Report.DataDefinition.FormulaFields("SecColHd").Text = "'Member'"
-                    End If
-                    ' The data source is attached after the formulas and header text are set,
-                    ' so the report is bound with its final layout.
-                    rptHO.m_Report.Database.Tables(0).SetDataSource(rsMember)
+                ' Order 1 groups rows by member account with the member in the first
+                ' column. Any other value groups by date and swaps the two columns.
+                If mReportOrder = 1 Then
+                    rptHO.m_Report.DataDefinition.FormulaFields("GrpFld1").Text = "{Command.Acno}"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SupGrp1").Text = "False"
+                    rptHO.m_Report.DataDefinition.FormulaFields("FstCol").Text = "{Command.Acn}"
+                    rptHO.m_Report.DataDefinition.FormulaFields("FstColHd").Text = "'Member'"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SndCol").Text = "Date({Command.TransactionDate})"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SecColHd").Text = "'Date'"
+                Else
+                    rptHO.m_Report.DataDefinition.FormulaFields("GrpFld1").Text = "{Command.TransactionDate}"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SupGrp1").Text = "True"
+                    rptHO.m_Report.DataDefinition.FormulaFields("FstCol").Text = "Date({Command.TransactionDate})"
+                    rptHO.m_Report.DataDefinition.FormulaFields("FstColHd").Text = "'Date'"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SndCol").Text = "{Command.Acn}"
+                    rptHO.m_Report.DataDefinition.FormulaFields("SecColHd").Text = "'Member'"
+                End If
+                ' The data source is attached after the formulas and header text are set,
+                ' so the report is bound with its final layout.
+                rptHO.m_Report.Database.Tables(0).SetDataSource(rsMember)
 
-                Catch ex As Exception
-                    Throw
-                End Try
             Else
                 ' If the report definition cannot be loaded, the function returns Nothing and
                 ' sets blnData to False.
