@@ -808,7 +808,7 @@ Public Class bDailyAgent
             If rsMain.Rows.Count <> 0 Then
                 FillProperties()
 
-                If LoginPSW.Trim <> pPassword.Trim Then
+                If LoginPSW.Trim = "" OrElse LoginPSW.Trim <> pPassword.Trim Then
                     ErrorStr = "Invalid Login Password"
                     Return False
                 End If

@@ -105,6 +105,26 @@ Public Class DailyDepositJobTests
     End Sub
 
     <Fact>
+    Public Sub AnAgentWithALoginIdAndNoPasswordCannotLogInWithAnEmptyOne()
+        Client.Run(AddressOf AgentLoginScenario)
+    End Sub
+
+    ' Daily deposit agents 72 (a login id, no password) and 73 (a login id and a password): an empty
+    ' password logs neither of them in; 73 logs in with its own.
+    Private Shared Sub AgentLoginScenario()
+        OpenBranch()
+        For Each a In {New With {.Code = 72, .Psw = ""}, New With {.Code = 73, .Psw = "Agent@73"}}
+            If Not New bDailyAgent().GetRecord(Br, a.Code) Then
+                Assert.True(New bDailyAgent With {.BranchCode = Br, .Code = a.Code, .AgentName = "J17 AGENT " & a.Code, .EntryDate = WorkingDate,
+                    .Operator_Renamed = 1, .LoginID = "J17AGENT" & a.Code, .LoginPSW = a.Psw}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            End If
+        Next
+        Assert.False(New bDailyAgent().GetRecordByLoginId("J17AGENT72", ""))
+        Assert.False(New bDailyAgent().GetRecordByLoginId("J17AGENT73", ""))
+        Assert.True(New bDailyAgent().GetRecordByLoginId("J17AGENT73", "Agent@73"))
+    End Sub
+
+    <Fact>
     Public Sub APPFAccountKeepsItsMaster()
         Client.Run(AddressOf PPFScenario)
     End Sub
