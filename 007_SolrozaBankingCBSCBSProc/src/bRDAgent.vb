@@ -855,7 +855,7 @@ Public Class bRDAgent
             rsMain = objRDAgent.GetRecordByLoginId(pLoginId)
             If rsMain.Rows.Count Then
                 FillProperties()
-                If Me.LoginPSW.Trim() <> pPassword.Trim() Then
+                If Me.LoginPSW.Trim() = "" OrElse Me.LoginPSW.Trim() <> pPassword.Trim() Then
                     Me.ErrorStr = "Invalid Login Password"
                     GetRecordByLoginId = False
                     Exit Function

@@ -109,8 +109,8 @@ Public Class DailyDepositJobTests
         Client.Run(AddressOf AgentLoginScenario)
     End Sub
 
-    ' Daily deposit agents 72 (a login id, no password) and 73 (a login id and a password): an empty
-    ' password logs neither of them in; 73 logs in with its own.
+    ' Daily deposit agents 72 (a login id, no password) and 73 (a login id and a password), RD agent 74
+    ' (a login id, no password): an empty password logs none of them in; 73 logs in with its own.
     Private Shared Sub AgentLoginScenario()
         OpenBranch()
         For Each a In {New With {.Code = 72, .Psw = ""}, New With {.Code = 73, .Psw = "Agent@73"}}
@@ -119,9 +119,14 @@ Public Class DailyDepositJobTests
                     .Operator_Renamed = 1, .LoginID = "J17AGENT" & a.Code, .LoginPSW = a.Psw}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             End If
         Next
+        If Not New bRDAgent().GetRecord(Br, 74) Then
+            Assert.True(New bRDAgent With {.BranchCode = Br, .Code = 74, .AgentName = "J17 RD AGENT 74", .EntryDate = WorkingDate,
+                .Operator_Renamed = 1, .LoginID = "J17RDAGENT74"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
         Assert.False(New bDailyAgent().GetRecordByLoginId("J17AGENT72", ""))
         Assert.False(New bDailyAgent().GetRecordByLoginId("J17AGENT73", ""))
         Assert.True(New bDailyAgent().GetRecordByLoginId("J17AGENT73", "Agent@73"))
+        Assert.False(New bRDAgent().GetRecordByLoginId("J17RDAGENT74", ""))
     End Sub
 
     <Fact>
