@@ -78,19 +78,28 @@ Partial Public Class dALM
                 " accounts.branchcode as sum12 from depositmaster, accounts where depositmaster.acno = accounts.acno and accounts.acno =0 "
             tblFinalData = OpenDataTable(strsql, tblFinalData, TableName, True)
 
+            ' Each scheme of the list goes in as a parameter, with any spaces or quotes around it
+            ' dropped: "11, '12'" binds 11 and 12 to @p0 and @p1.
+            Dim arrSchemes() As String = Split(strAcTypeList, ",")
+            Dim arrSchemeParams(UBound(arrSchemes)) As String
+            For i As Integer = 0 To UBound(arrSchemes)
+                arrSchemes(i) = Trim(arrSchemes(i)).Trim("'"c)
+                arrSchemeParams(i) = "@p" & i
+            Next
+
             If DBType = DataBaseTypeEnum.Oracle Then
                 strsql = "Select distinct a.Scheme,b.AccountName From DepositMaster a, AccountType b, accounts c " & _
                     " Where b.code = a.Scheme and UPPER(c.currencycode) = UPPER(b.currencycode) and a.acno = c.acno and UPPER(c.currencycode) = UPPER(b.currencycode) " & _
-                    " and " & strAcnoCond & " and a.scheme in (" & strAcTypeList & ") " & _
+                    " and " & strAcnoCond & " and a.scheme in (" & Join(arrSchemeParams, ",") & ") " & _
                     "order by a.Scheme "
             Else
                 strsql = "Select distinct a.Scheme,b.AccountName From DepositMaster a, AccountType b, accounts c " & _
                     " Where b.code = a.Scheme and c.currencycode = b.currencycode and a.acno = c.acno and c.currencycode = b.currencycode " & _
-                    " and " & strAcnoCond & " and a.scheme in (" & strAcTypeList & ") " & _
+                    " and " & strAcnoCond & " and a.scheme in (" & Join(arrSchemeParams, ",") & ") " & _
                     "order by a.Scheme "
             End If
 
-            tblFD = OpenDataTable(strsql, tblFD, TableName, True)
+            tblFD = OpenParamTable(TableName, strsql, arrSchemes)
 
             If Not (tblFD.Rows.Count > 0) Then
                 strError = "Record Not Found "
