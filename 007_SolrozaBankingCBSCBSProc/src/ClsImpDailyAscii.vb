@@ -113,6 +113,8 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
             ImportReports = New DataTable
             DailyAsciiImpLogObj = New bDailyAsciiImpLog
             ASCIIFileName = FileName
+            ' The record buffer holds vintRecLen characters, so each FileGet reads that many.
+            ArrRecord(27) = Space(vintRecLen)
             WLen = Len(ArrRecord(27).ToString)
             DistributionRec = Nothing
 
@@ -160,7 +162,7 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
             FailedRecCnt = 0
             DistributionRec = DailyDepositTrans.GetDistributionListForAgent(AgentCode, CDate(TrnDate), 0, 0)
             While Not EOF(FileFreeNo)
-                FileGet(FileFreeNo, ArrRecord(27).ToString)
+                FileGet(FileFreeNo, ArrRecord(27), , True)
 
                 FailedRecCnt = RecCnt
                 ' Layout is columns 1-10 date, 11-16 account serial, 17-20 amount. Lines with an
