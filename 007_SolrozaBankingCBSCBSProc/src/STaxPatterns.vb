@@ -290,77 +290,82 @@ Public Class STaxPatterns
                rsListOfRec = GetListByTaxCode_PatternCode(TaxCode, PatternCode)
                ' If stored rows exist the mode becomes Edit, and if there are none it becomes
                ' Add. If the lookup returns Nothing, the caller's mode is kept.
-               If Not rsListOfRec Is Nothing Then
-                   If rsListOfRec.Rows.Count > 0 Then
-                       UpdateMode = DataUpdateEnum.Update
-                       For Each rw As DataRow In rsListOfRec.Rows
-                           ' Every stored row's Auto must also be present in dtDetail, or the
-                           ' lookup in RecordChanges finds no row and fails.
-                           RecordChanges(rw)
-                           ' The change history is written before Delete because a deleted row's
-                           ' current values can no longer be read. Delete only marks each fetched
-                           ' row, so the For Each over Rows keeps running.
-                           rw.Delete()
-                       Next
-                       ' All stored slabs of the pattern go to the data layer marked deleted. The
-                       ' edited list is then inserted again from scratch below.
-                       If objData.InsertUpdateRecord(rsListOfRec) Then
-                       End If
-                   Else
-                       UpdateMode = DataUpdateEnum.Insert
-                   End If
-               End If
-
-               ' dtDetail must have been set through GetDetailList first. Each of its rows needs
-               ' Auto, TaxCode, PatternName, ValidFrom, ValidTo, FromRS, ToRS, Flat, Percentage,
-               ' Round and Exemption.
-               For i As Short = 0 To dtDetail.Rows.Count - 1
-                   mvarAuto = dtDetail.Rows(i).Item("Auto")
-                   mvarTaxCode = dtDetail.Rows(i).Item("TaxCode")
-                   If UpdateMode = DataUpdateEnum.Insert Then
-                       ' Only the first slab starts from PatternCode 0. Later slabs keep the
-                       ' PatternCode that FillProperties read back after the previous save, so
-                       ' all slabs of a new pattern share one code.
-                       If i = 0 Then
-                           mvarPatternCode = 0
-                       End If
-                       mvarSlab = 0
-                   End If
-                   If UpdateMode = DataUpdateEnum.Update Then
-                       ' When the row is found, GetRecord loads it into the properties,
-                       ' overwriting the TaxCode read above before the list values are applied.
-                       Dim bFound As Boolean = GetRecord(mvarAuto)
-                       If Not bFound Then
+               ' The stored slabs are deleted and the list inserted in one transaction, so a row
+               ' that fails leaves the pattern's stored slabs as they were.
+               Using txScope As New Transactions.TransactionScope()
+                   If Not rsListOfRec Is Nothing Then
+                       If rsListOfRec.Rows.Count > 0 Then
+                           UpdateMode = DataUpdateEnum.Update
+                           For Each rw As DataRow In rsListOfRec.Rows
+                               ' Every stored row's Auto must also be present in dtDetail, or the
+                               ' lookup in RecordChanges finds no row and fails.
+                               RecordChanges(rw)
+                               ' The change history is written before Delete because a deleted row's
+                               ' current values can no longer be read. Delete only marks each fetched
+                               ' row, so the For Each over Rows keeps running.
+                               rw.Delete()
+                           Next
+                           ' All stored slabs of the pattern go to the data layer marked deleted. The
+                           ' edited list is then inserted again from scratch below.
+                           If objData.InsertUpdateRecord(rsListOfRec) Then
+                           End If
+                       Else
                            UpdateMode = DataUpdateEnum.Insert
+                       End If
+                   End If
+
+                   ' dtDetail must have been set through GetDetailList first. Each of its rows needs
+                   ' Auto, TaxCode, PatternName, ValidFrom, ValidTo, FromRS, ToRS, Flat, Percentage,
+                   ' Round and Exemption.
+                   For i As Short = 0 To dtDetail.Rows.Count - 1
+                       mvarAuto = dtDetail.Rows(i).Item("Auto")
+                       mvarTaxCode = dtDetail.Rows(i).Item("TaxCode")
+                       If UpdateMode = DataUpdateEnum.Insert Then
+                           ' Only the first slab starts from PatternCode 0. Later slabs keep the
+                           ' PatternCode that FillProperties read back after the previous save, so
+                           ' all slabs of a new pattern share one code.
+                           If i = 0 Then
+                               mvarPatternCode = 0
+                           End If
                            mvarSlab = 0
                        End If
-                   End If
-                   mvarPatternName = dtDetail.Rows(i).Item("PatternName")
-                   mvarValidFrom = dtDetail.Rows(i).Item("ValidFrom")
-                   mvarValidTo = dtDetail.Rows(i).Item("ValidTo")
-                   ' Slabs are renumbered from list order, e.g. the third row of dtDetail is
-                   ' saved as Slab 3, whatever number it had before.
-                   mvarSlab = i + 1
-                   ' Base, Minimum, PartOf, Charge and Maximum are not taken from the list. They
-                   ' keep whatever the properties already hold.
-                   mvarFromRS = dtDetail.Rows(i).Item("FromRS")
-                   mvarToRS = dtDetail.Rows(i).Item("ToRS")
-                   mvarFlat = dtDetail.Rows(i).Item("Flat")
-                   mvarPercentage = dtDetail.Rows(i).Item("Percentage")
-                   ' Round is the only column here allowed to be null. A null in PatternName,
-                   ' FromRS, ToRS, Flat, Percentage or Exemption fails the conversion and raises
-                   ' an error.
-                   If dtDetail.Rows(i).IsNull("Round") Then
-                       mvarRound = 0
-                   Else
-                       mvarRound = dtDetail.Rows(i).Item("Round")
-                   End If
+                       If UpdateMode = DataUpdateEnum.Update Then
+                           ' When the row is found, GetRecord loads it into the properties,
+                           ' overwriting the TaxCode read above before the list values are applied.
+                           Dim bFound As Boolean = GetRecord(mvarAuto)
+                           If Not bFound Then
+                               UpdateMode = DataUpdateEnum.Insert
+                               mvarSlab = 0
+                           End If
+                       End If
+                       mvarPatternName = dtDetail.Rows(i).Item("PatternName")
+                       mvarValidFrom = dtDetail.Rows(i).Item("ValidFrom")
+                       mvarValidTo = dtDetail.Rows(i).Item("ValidTo")
+                       ' Slabs are renumbered from list order, e.g. the third row of dtDetail is
+                       ' saved as Slab 3, whatever number it had before.
+                       mvarSlab = i + 1
+                       ' Base, Minimum, PartOf, Charge and Maximum are not taken from the list. They
+                       ' keep whatever the properties already hold.
+                       mvarFromRS = dtDetail.Rows(i).Item("FromRS")
+                       mvarToRS = dtDetail.Rows(i).Item("ToRS")
+                       mvarFlat = dtDetail.Rows(i).Item("Flat")
+                       mvarPercentage = dtDetail.Rows(i).Item("Percentage")
+                       ' Round is the only column here allowed to be null. A null in PatternName,
+                       ' FromRS, ToRS, Flat, Percentage or Exemption fails the conversion and raises
+                       ' an error.
+                       If dtDetail.Rows(i).IsNull("Round") Then
+                           mvarRound = 0
+                       Else
+                           mvarRound = dtDetail.Rows(i).Item("Round")
+                       End If
 
-                   mvarExemption = dtDetail.Rows(i).Item("Exemption")
-                   ' Every slab is saved as a new row whatever UpdateMode says, so the mode only
-                   ' decides how PatternCode and Slab are prepared.
-                   InsertUpdateRecord(DataUpdateEnum.Insert)
-               Next
+                       mvarExemption = dtDetail.Rows(i).Item("Exemption")
+                       ' Every slab is saved as a new row whatever UpdateMode says, so the mode only
+                       ' decides how PatternCode and Slab are prepared.
+                       InsertUpdateRecord(DataUpdateEnum.Insert)
+                   Next
+                   txScope.Complete()
+               End Using
 
                If strAddOnTypeList <> "" Then
                    Dim objData1 As New CBSData.dSTaxAddOns
