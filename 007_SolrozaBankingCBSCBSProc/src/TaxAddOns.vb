@@ -119,11 +119,12 @@ Public Class TaxAddOns
         Dim NewdSTaxAddOns As New CBSData.dSTaxAddOns
         Try
 
-            ' Or evaluates both sides. On Add, or when nothing is loaded yet, rsMain is reloaded
-            ' for the current tax and pattern codes with item code 0, and the result is not
-            ' checked.
+            ' Or evaluates both sides. On Add, rsMain is reloaded for the current tax and pattern
+            ' codes with item code 0, which no stored row has, so the new row is its only row. An
+            ' Edit with nothing loaded yet reads the row of the set item code, leaving the set
+            ' rate and exemption in place. The result is not checked.
             If rsMain Is Nothing Or UpdateMode = EnumClass.DataUpdateEnum.Insert Then
-                GetRecord(mvarTaxCode, mvarPatternCode, 0)
+                rsMain = NewdSTaxAddOns.GetRecord(mvarTaxCode, mvarPatternCode, IIf(UpdateMode = EnumClass.DataUpdateEnum.Insert, 0, mvarTaxAddONItemCode))
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 dr = rsMain.NewRow()

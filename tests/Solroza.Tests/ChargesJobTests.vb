@@ -305,6 +305,30 @@ Public Class ChargesJobTests
         Assert.Equal(5D, New bChargeCalc().GetServicetax(taxHd.Code, tp.PatternCode, IncomeHead, WorkingDate, 100D, info))
     End Sub
 
+    ' An add-on item's rate edited on a fresh object, its codes set and nothing loaded: the item's
+    ' own row takes the new rate.
+    <Fact>
+    Public Sub AnAddOnItemsRateIsEditedWithoutLoadingItFirst()
+        Client.Run(AddressOf AddOnEditScenario)
+    End Sub
+
+    Private Shared Sub AddOnEditScenario()
+        Dim taxHd As New bsTaxMaster With {.Descr = "J23 EDITED TAX", .GlAcNo = TaxHead}
+        Assert.True(taxHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim addOnHd As New bsTaxMaster With {.Descr = "J23 EDITED ADD-ON", .GlAcNo = TaxHead}
+        Assert.True(addOnHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim tp As New STaxPatterns With {.TaxCode = taxHd.Code, .PatternName = "J23 EDITED", .ValidFrom = WorkingDate,
+            .ValidTo = #12/31/2099#, .FromRS = 0, .ToRS = 1000000D, .Percentage = 10}
+        Assert.True(tp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New TaxAddOns With {.TaxCode = taxHd.Code, .PatternCode = tp.PatternCode, .TaxAddONItemCode = addOnHd.Code,
+            .Rate_Renamed = 2D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New TaxAddOns With {.TaxCode = taxHd.Code, .PatternCode = tp.PatternCode, .TaxAddONItemCode = addOnHd.Code,
+            .Rate_Renamed = 3D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim stored As New TaxAddOns
+        Assert.True(stored.GetRecord(taxHd.Code, tp.PatternCode, addOnHd.Code))
+        Assert.Equal(3D, stored.Rate_Renamed)
+    End Sub
+
     Friend Const BlockPattern As String = "27"
 
     ' Sub-pattern 27/1 charged on a value, its two block slabs left without a flat amount. Once.
