@@ -179,8 +179,8 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
                             Next
                             AC = AC & Trim(Mid(ArrRecord(27).ToString, 11, 6))
                             ''************************New Code for matching record
-                            While DistributionRec.Rows.Count > 0
-                                If CDbl(DistributionRec.Rows(0)("AcNo")) = AC Then
+                            For Each rwDist As DataRow In DistributionRec.Rows
+                                If CDbl(rwDist("AcNo")) = AC Then
                                     dr = ImportReports.NewRow
                                     dr("BranchCode") = BranchId
                                     dr("AcNo") = AC
@@ -188,12 +188,12 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
                                     ' type.
                                     dr("TransAmt") = Mid(ArrRecord(27).ToString, 17, 4)
                                     ' One thirtieth of the installment, e.g. 900 gives 30.
-                                    dr("InstAmt") = CDbl(DistributionRec.Rows(0)("InstallmentAmount")) / 30
+                                    dr("InstAmt") = CDbl(rwDist("InstallmentAmount")) / 30
                                     dr("AgentCode") = AgentCode
                                     dr("WDate") = TrnDate
                                     ImportReports.Rows.Add(dr)
                                 End If
-                            End While
+                            Next
 
 
                             UnProcessedRecCnt += 1
