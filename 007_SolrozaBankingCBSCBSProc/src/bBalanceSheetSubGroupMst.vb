@@ -185,11 +185,11 @@ Public Class bBalanceSheetSubGroupMst
         Try
             Dim DR As DataRow
             obj = New Solroza.Banking.CBS.CBSData.dBalanceSheetSubGroupMst
-            ' With no table loaded, the stored row is fetched first. If it exists, GetRecord also
-            ' reloads the properties from it.
+            ' With no table loaded, the stored row is fetched first. The properties keep the
+            ' values the caller set.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                GetRecord(GroupID, SubGroupCode)
+                rsMain = obj.GetRecord(GroupID, SubGroupCode, "")
             End If
             If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Clear()

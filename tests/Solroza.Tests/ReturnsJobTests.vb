@@ -522,6 +522,24 @@ Public Class ReturnsJobTests
         Assert.Equal({"TERM DEPOSITS", "RECURRING DEPOSITS"}, DirectCast(doc.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Description"))).ToArray())
     End Sub
 
+    ' A balance-sheet subgroup entered, then renamed from a fresh screen that sets the stored keys and
+    ' the new name: the new name is saved.
+    <Fact>
+    Public Sub ASubgroupRenamedFromAFreshScreenKeepsTheNewName()
+        Client.Run(AddressOf SubGroupRenameScenario)
+    End Sub
+
+    Private Shared Sub SubGroupRenameScenario()
+        Dim entered As New bBalanceSheetSubGroupMst With {.GroupID = 9341, .Descr = "J34 CASH IN HAND"}
+        Assert.True(entered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim screen As New bBalanceSheetSubGroupMst With {.Auto = entered.Auto, .GroupID = 9341, .SubGroupCode = entered.SubGroupCode,
+                                                         .IndexID = entered.IndexID, .Descr = "J34 CASH AND BANK"}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim back As New bBalanceSheetSubGroupMst
+        Assert.True(back.GetRecord(9341, entered.SubGroupCode))
+        Assert.Equal("J34 CASH AND BANK", back.Descr)
+    End Sub
+
     Private Const AlmHead As Double = 9999001003401
     Private Const AlmFunding As Double = 9999001003402
 
