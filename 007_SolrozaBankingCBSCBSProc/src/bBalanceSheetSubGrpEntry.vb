@@ -138,7 +138,7 @@ Public Class bBalanceSheetSubGrpEntry
 
                 Me.IndexID = IIf(IsDBNull(.Rows(0)("IndexID")), 0, .Rows(0)("IndexID"))
 
-                Me.ScheduleNo = IIf(IsDBNull(.Rows(0)("ScheduleNo")), 0, .Rows(0)("ScheduleNo"))
+                Me.ScheduleNo = IIf(IsDBNull(.Rows(0)("ScheduleNo")), "", .Rows(0)("ScheduleNo"))
 
                 Me.CashFlow = IIf(IsDBNull(.Rows(0)("CashFlow")), 0, .Rows(0)("CashFlow"))
 

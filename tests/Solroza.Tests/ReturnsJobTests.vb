@@ -540,6 +540,25 @@ Public Class ReturnsJobTests
         Assert.Equal("J34 CASH AND BANK", back.Descr)
     End Sub
 
+    ' A balance-sheet subgroup entry without a schedule number, loaded and saved again, keeps no schedule number.
+    <Fact>
+    Public Sub ASubgroupEntryWithoutAScheduleIsSavedAgainWithoutOne()
+        Client.Run(AddressOf SubGrpEntryScheduleScenario)
+    End Sub
+
+    Private Shared Sub SubGrpEntryScheduleScenario()
+        Dim entered As New bBalanceSheetSubGrpEntry With {.GroupID = 9342, .Descr = "J34 RESERVES"}
+        Assert.True(entered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim code As Object = Rows("select max(SubGroupCode) from BalanceSheetSubGrpEntry where GroupID = 9342").Rows(0)(0)
+        Dim screen As New bBalanceSheetSubGrpEntry
+        Assert.True(screen.GetRecord(9342, CLng(code)))
+        screen.Descr = "J34 GENERAL RESERVES"
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim saved As DataRow = Rows("select Descr, ScheduleNo from BalanceSheetSubGrpEntry where GroupID = 9342 and SubGroupCode = " & code).Rows(0)
+        Assert.Equal("J34 GENERAL RESERVES", saved("Descr"))
+        Assert.True(IsDBNull(saved("ScheduleNo")))
+    End Sub
+
     Private Const AlmHead As Double = 9999001003401
     Private Const AlmFunding As Double = 9999001003402
 
