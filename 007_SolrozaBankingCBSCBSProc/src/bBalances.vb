@@ -38,10 +38,10 @@ Public Class bBalances
     Private mvarClosingBalance As Decimal
     Private mvarBranchCode As Integer
     ''' <summary>
-    ''' Starts as an empty table rather than Nothing. GetRecord replaces it with whatever table
-    ''' dBalances returns.
+    ''' Starts as Nothing, so InsertUpdateRecord loads the table's columns first. GetRecord replaces
+    ''' it with whatever table dBalances returns.
     ''' </summary>
-    Private rsMain As DataTable = New DataTable
+    Private rsMain As DataTable
 
 #End Region
 
@@ -178,11 +178,11 @@ Public Class bBalances
         Try
             Dim objDBalances As New dBalances
             Dim blnResult As Boolean
-            ' Reloads using the current Acno and TrnDate, so set both before saving on a fresh
-            ' table.
+            ' Loads the stored row for the current Acno and TrnDate, so set both before saving on
+            ' a fresh object. The properties keep the values the caller set.
             If rsMain Is Nothing Then
                 rsMain = New DataTable
-                Call GetRecord(Acno, TrnDate)
+                rsMain = objDBalances.GetRecord(Acno, TrnDate)
             End If
             ' FillRs always writes into Rows(0). The row added here is the one filled only when
             ' the table was empty beforehand.

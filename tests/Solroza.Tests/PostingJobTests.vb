@@ -200,6 +200,22 @@ Public Class PostingJobTests
         RejectAll(posted)
     End Sub
 
+    ' A day's balance of an account added on a fresh object, as the day end adds one, is read back.
+    <Fact>
+    Public Sub ADaysBalanceAddedOnAFreshObjectIsReadBack()
+        Client.Run(AddressOf DayBalanceScenario)
+    End Sub
+
+    Private Shared Sub DayBalanceScenario()
+        Const acno As Double = 1001010000907
+        Dim day As Date = WorkingDate.AddDays(CInt(Rows("select count(*) from balances where acno = " & acno).Rows(0)(0)))
+        Dim added As New bBalances With {.Acno = acno, .TrnDate = day, .BranchCode = 1001, .OpeningBalance = 250D, .ClosingBalance = 750D}
+        Assert.True(added.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bBalances
+        Assert.True(back.GetRecord(acno, day))
+        Assert.Equal(750D, back.ClosingBalance)
+    End Sub
+
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
         Dim dr As bDailyTransactions = Voucher(1001, DrHead, EnumClass.TransactionNatureEnum.TransferDebit, amount, "J07 TRANSFER")
