@@ -836,7 +836,7 @@ Public Class bBankCreditLine
                     End If
                 ElseIf intPassRej = TransactionPassRejectEnum.Pass Then
                     If Authorised = 1 Then
-                        Authorised = BooleanEnum.BooleanFalse
+                        Authorised = 0
                         ' The operator who entered the line cannot pass it. The message is
                         ' appended to ErrorStr with a "|" separator and False is returned.
                         If Operator1 = lgSpr Then
@@ -845,6 +845,8 @@ Public Class bBankCreditLine
                             Exit Function
                         End If
                         Supervisor = lgSpr
+                        FillRs()
+                        PassRejectCreditLine = New dBankCreditLine().InsertUpdateRecord(rsMain)
                     ElseIf Authorised = 2 Then
                         Authorised = BooleanEnum.BooleanFalse
                         ' Likewise, the operator who made the correction cannot pass it.

@@ -190,6 +190,25 @@ Public Class LimitJobTests
         Assert.Equal({9S, 0S}, {frz2.Status, frz2.Authorised})
     End Sub
 
+    ' A new non-fund bank credit line waiting to be passed (Authorised 1) is passed by a second user: it
+    ' is saved as passed (Authorised 0) with its supervisor.
+    <Fact>
+    Public Sub ANewBankCreditLinePassedByASecondUserIsSavedAsPassed()
+        Client.Run(AddressOf BankLinePassScenario)
+    End Sub
+
+    Private Shared Sub BankLinePassScenario()
+        BankCreditLine()
+        Dim l As New bBankCreditLine With {.TITLE = "J20 NON FUND LINE", .NonFundAmount = 200000D, .CurrencyCode = "INR",
+            .SanctionDate = #4/1/2026#, .Startdate = #4/1/2026#, .EndDate = #3/31/2028#, .Operator1 = 1}
+        Assert.True(l.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), l.ErrorStr)
+        Call New Db().Execute("update BankCreditLine set Authorised = 1 where Auto = " & l.Auto)
+        Assert.True(New bBankCreditLine().PassRejectCreditLine(l.Auto, 2, EnumClass.TransactionPassRejectEnum.Pass))
+        Dim passed As New bBankCreditLine
+        Assert.True(passed.GetRecord(l.Auto))
+        Assert.Equal({0S, 2}, {passed.Authorised, passed.Supervisor})
+    End Sub
+
     ' The bank's credit line of 100 lakh for two years from 1-Apr-2026, entered once (the bank's total for
     ' sanction raised to cover it); it is dated with the head office's working date (branch 0 is read as
     ' 9999, the starting head office).
