@@ -417,7 +417,7 @@ Public Class bBillCollection
     'Returns: True when record is available
     'Called By: Forms
     '*****************************************************
-    Public Function GetRecord(ByRef pAuto As Short) As Boolean
+    Public Function GetRecord(ByRef pAuto As Integer) As Boolean
         Try
 
             Dim obj As New dBillCollection

@@ -6,10 +6,9 @@ Public Class dBillCollection : Inherits DataCommon
 
 #Region "Default Functions"
     ''' <summary>
-    ''' A non-blank sQuery runs as given and pAuto is ignored. Because pAuto is Int16, it cannot
-    ''' exceed 32767.
+    ''' A non-blank sQuery runs as given and pAuto is ignored.
     ''' </summary>
-    Public Function GetRecord(ByVal pAuto As Int16, Optional ByVal sQuery As String = "") As DataTable
+    Public Function GetRecord(ByVal pAuto As Integer, Optional ByVal sQuery As String = "") As DataTable
         Dim rs As DataTable
         Dim sSQL As String
         Try

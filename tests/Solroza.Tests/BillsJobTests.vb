@@ -586,6 +586,22 @@ Public Class BillsJobTests
         Client.Run(AddressOf BillCollectionScenario)
     End Sub
 
+    ' A bill of a biller's file numbered above 32767 is loaded by its number.
+    <Fact>
+    Public Sub ABillNumberedAbove32767IsLoadedByItsNumber()
+        Client.Run(AddressOf LargeBillNumberScenario)
+    End Sub
+
+    Private Shared Sub LargeBillNumberScenario()
+        Call New Db().Execute("insert into BillCollection (Auto, BillRefNo, CustNo, Amount) values (40000, 'J22 FILE BILL', 1, 900)")
+        Dim back As New bBillCollection
+        Dim no As Integer = 40000
+        Dim found As Boolean = back.GetRecord(no)
+        Call New Db().Execute("delete from BillCollection where Auto = 40000")
+        Assert.True(found)
+        Assert.Equal("J22 FILE BILL", back.BillRefNo)
+    End Sub
+
     ' A collected bill passed by a second user, then another entered and rejected on the same day.
     Private Shared Sub BillCollectionScenario()
         Dim day As Date = #3/3/2027#
