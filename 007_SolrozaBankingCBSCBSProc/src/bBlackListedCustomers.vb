@@ -555,7 +555,7 @@ Public Class bBlackListedCustomers
 	''' Loads one entry by AutoId into rsMain and the properties. rsMain is replaced even when
 	''' nothing is found; the result is then False and the properties keep their earlier values.
 	''' </summary>
-	Public Function GetRecord(ByRef pAuto As Short) As Boolean
+	Public Function GetRecord(ByRef pAuto As Integer) As Boolean
         Dim rsTemp As dBlackListedCustomers
 
         Try

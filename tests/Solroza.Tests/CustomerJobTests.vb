@@ -111,4 +111,23 @@ Public Class CustomerJobTests
         Assert.Null(back.Photo)
     End Sub
 
+    ' A blacklist entry numbered above 32767 (the numbers run on from the largest one) is passed
+    ' by its supervisor and read back.
+    <Fact>
+    Public Sub ABlacklistEntryNumberedAbove32767IsPassedAndReadBack()
+        Client.Run(AddressOf BlacklistEntryScenario)
+    End Sub
+
+    Private Shared Sub BlacklistEntryScenario()
+        Dim db As New Db
+        Dim id As Integer = Math.Max(40000, CInt(db.Scalar("SELECT COALESCE(MAX(AutoId), 0) + 1 FROM BlackListedCustomers")))
+        db.Execute("INSERT INTO BlackListedCustomers (AutoId, InstructingAuthority, FirstName, LastName, Operator, Authorised, Status) " &
+                   "VALUES (" & id & ", 0, 'RAVI', 'SETH', 1, 0, 1)")
+        Assert.True(New bBlackListedCustomers().PassRejectForEntry(EnumClass.TransactionPassRejectEnum.Pass, 2, id, 1001))
+        Dim back As New bBlackListedCustomers
+        Assert.True(back.GetRecord(id))
+        Assert.Equal("RAVI", back.FirstName)
+        Assert.Equal(CShort(EnumClass.AuthorisedEnum.Authorised), back.Authorised)
+    End Sub
+
 End Class
