@@ -7,7 +7,7 @@ Public Class dBlackListedCustomers
     Inherits DataCommon
     Private Const TableName As String = "BlackListedCustomers"
     Private Const gModuleName As String = "Solroza.Banking.CBS.CBSData.dBlackListedCustomers"
-    Public Function GetRecord(ByRef pAuto As Short, Optional ByRef sQuery As String = "") As DataTable
+    Public Function GetRecord(ByRef pAuto As Integer, Optional ByRef sQuery As String = "") As DataTable
         Dim sSql As String
         Try
             If sQuery.Trim() = "" Then
