@@ -277,7 +277,8 @@ Public Class bBrGradeAcTypeCharges
             dBrGrAcTypeChgs = New dBrGradeAcTypeCharges
             If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 'Used for Insert/Update
-                dBrGrAcTypeChgs.InsertUpdateRecord(rsMain)
+                FillRs()
+                ret = dBrGrAcTypeChgs.InsertUpdateRecord(rsMain)
                 UpdateMode = EnumClass.DataUpdateEnum.Insert
             End If
 
@@ -293,7 +294,8 @@ Public Class bBrGradeAcTypeCharges
             End If
 
             'code added for insertion in rsdetail in maain table starts here    
-            For iItem = 0 To (rsDetail.Rows.Count - 1)
+            ' rsDetail is set only by LetAppliedChargesNo; PassReject sets none.
+            For iItem = 0 To (If(rsDetail Is Nothing, 0, rsDetail.Rows.Count) - 1)
                 drNewRow = rsMain.NewRow()
                 rsMain.Rows.Add(drNewRow)
 
@@ -311,8 +313,9 @@ Public Class bBrGradeAcTypeCharges
                 ret = dBrGrAcTypeChgs.InsertUpdateRecord(rsMain)
                 Return ret
             Else
-                ' Nothing to save is reported as failure.
-                Return False
+                ' With nothing more to save, an update returns its own save's result and an insert
+                ' reports failure.
+                Return ret
             End If
 
         Catch ex As Exception

@@ -159,6 +159,35 @@ Public Class ChargesJobTests
         End Try
     End Sub
 
+    ' The grade's charge copied to another account type is passed by the supervisor: it reads back
+    ' authorised by him and passed.
+    <Fact>
+    Public Sub AGradesChargeForAnAccountTypeIsPassed()
+        Client.Run(AddressOf PassScenario)
+    End Sub
+
+    Private Shared Sub PassScenario()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
+        ChequeBookCharge()
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim grade As Short = CShort(Val(branch.BranchGrade)), chg As Short = EnumCharges.ChargesEnum.chgChequebookIssueCharges
+        Dim copy As New bBrGradeAcTypeCharges
+        Try
+            Assert.True(copy.CopyEntries(grade, grade, "INR", "INR", 10, 11))
+            Assert.True(New bBrGradeAcTypeCharges().PassReject(2, grade, 11, chg, EnumClass.TransactionPassRejectEnum.Pass))
+            Dim back As New bBrGradeAcTypeCharges
+            Assert.True(back.GetRecord(grade, 11, chg))
+            Assert.Equal(CByte(1), back.IsAuthorised)
+            Assert.Equal(2, back.Supervisor)
+            Assert.Equal(CByte(1), back.Status)
+        Finally
+            copy.CancelCopyEntries(grade, 11)
+        End Try
+    End Sub
+
     ' A slab that charges per unit and by block alike (1 a leaf; 5 a block of 10 leaves, none free): a
     ' book of 25 leaves takes the block charge on its 3 blocks, 15, not on the 25 leaves themselves.
     <Fact>
