@@ -169,7 +169,7 @@ Public Class bBranchGrade
         Try
             Dim db As New Solroza.Banking.CBS.CBSData.dBranchGrade
 
-            rs = db.GetRecord(Me.GradeId, "")
+            rs = db.GetRecord(pGradeId, "")
             If rs Is Nothing Then
                 Return False
             Else
@@ -181,7 +181,7 @@ Public Class bBranchGrade
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsExisting", gModuleName)
         End Try
-        Return False
+        Return True
     End Function
     ''' <summary>
     ''' Both checks always run, so ErrorStr can carry both messages at once.

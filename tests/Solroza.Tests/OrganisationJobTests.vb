@@ -140,6 +140,26 @@ Public Class OrganisationJobTests
         Assert.Equal(#12/14/2026#, branch.WorkingDate)
     End Sub
 
+    ' A branch grade entered once is found by its id.
+    <Fact>
+    Public Sub AStoredBranchGradeIsFoundByItsId()
+        Client.Run(AddressOf GradeScenario)
+    End Sub
+
+    Private Shared Sub GradeScenario()
+        Dim found As DataRow() = New bBranchGrade().GetList().Select("GradeDesc = 'J02 GRADE'")
+        Dim id As Integer
+        If found.Length = 0 Then
+            Dim grade As New bBranchGrade
+            id = grade.AutoNo()
+            grade.GradeId = id : grade.GradeDesc = "J02 GRADE" : grade.CorrectedOpr = 1 : grade.CorrectedNode = 3
+            Assert.True(grade.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Else
+            id = CInt(found(0)("GradeId"))
+        End If
+        Assert.True(New bBranchGrade().IsExisting(CShort(id)))
+    End Sub
+
     <Fact>
     Public Sub J02_ASecondBranchWithItsMastersIsSetUpAndItsChangeLogged()
         Client.Run(AddressOf MastersScenario)
