@@ -179,6 +179,7 @@ Public Class bBrokerMaster
                 Dim PreBrokerAcno As Double
                 Dim PreLastCommApplDate
                 Dim PreCommApplied As Decimal
+                Dim strOld As String = "", strNew As String = ""
 
                 ' Nulls map to the same defaults FillProperties uses. A field left unedited since
                 ' loading therefore compares equal and is not logged. A null Descr and an empty
@@ -211,6 +212,11 @@ Public Class bBrokerMaster
 
                 End If
 
+                If AreOldDateNewDateDiffer(PreLastCommApplDate, Me.LastCommApplDate, strOld, strNew) Then
+                    Changed = True
+                    oChangeHistory.AddChanges(9999, nNodeSerialNo, "BrokerMaster", "LastCommApplDate", strOld, "Old LastCommApplDate: " & strOld, strNew, "New LastCommApplDate: " & strNew, 0, 0, dWorkingDate, Me.Operator_Renamed, Me.Operator_Renamed, 1, Me.NodeId, DBNull.Value, Me.mvarCode, 0, 0, Nothing)
+
+                End If
 
                 If PreCommApplied <> Me.CommApplied Then
                     Changed = True

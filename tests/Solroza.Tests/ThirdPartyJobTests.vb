@@ -144,4 +144,29 @@ Public Class ThirdPartyJobTests
         Assert.Equal(legs, CInt(Rows(returnLegs).Rows(0)(0)))
     End Sub
 
+    ' A broker's last commission date, and nothing else, edited and saved: the change is logged with
+    ' its old and new dates.
+    <Fact>
+    Public Sub ABrokersLastCommissionDateChangeIsLogged()
+        Client.Run(AddressOf BrokerScenario)
+    End Sub
+
+    Private Shared Sub BrokerScenario()
+        Dim code As Object = Rows("select code from BrokerMaster where descr = 'J31 BROKER'").Rows.Cast(Of DataRow).Select(Function(r) r(0)).FirstOrDefault()
+        If code Is Nothing Then
+            Dim added As New bBrokerMaster With {.Descr = "J31 BROKER", .BrokerType = 1, .LastCommApplDate = #11/30/2026#, .Operator_Renamed = 1}
+            Assert.True(added.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            code = Rows("select code from BrokerMaster where descr = 'J31 BROKER'").Rows(0)(0)
+        End If
+        Dim broker As New bBrokerMaster
+        Assert.True(broker.GetRecord(CInt(code)))
+        Dim oldDate As Date = CDate(broker.LastCommApplDate)
+        Dim newDate As Date = If(oldDate = #11/30/2026#, #12/14/2026#, #11/30/2026#)
+        broker.LastCommApplDate = newDate : broker.Operator_Renamed = 1 : broker.NodeId = 3
+        Assert.True(broker.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim logged As DataTable = Rows("select OldValue, NewValue from ChangeHistory where FirstCode = " & CInt(code) &
+            " and NewDesc like 'New LastCommApplDate%' and NewValue = '" & newDate.ToString("dd/MM/yyyy") & "'")
+        Assert.Contains(oldDate.ToString("dd/MM/yyyy"), logged.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("OldValue"))))
+    End Sub
+
 End Class
