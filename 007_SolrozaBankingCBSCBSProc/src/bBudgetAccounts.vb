@@ -75,10 +75,12 @@ Public Class bBudgetAccounts
                 GetRecord(BudgetId)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 Dim dr As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(dr)
             End If
-            ' Only Rows(0) is written; with no existing record the added row is that row.
+            ' Only Rows(0) is written; for an insert the rows held before are cleared, so the added
+            ' row is that row.
             FillRs()
             Status = dataObject.InsertUpdateRecord(rsMain)
             InsertUpdateRecord = Status

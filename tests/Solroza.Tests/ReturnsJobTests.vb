@@ -133,6 +133,25 @@ Public Class ReturnsJobTests
         Assert.Equal(95000.0, added.CurrYearApprovedBudget)
     End Sub
 
+    ' A budget head linked to one ledger account, then to a second by the same screen object: both
+    ' links are stored.
+    <Fact>
+    Public Sub ASecondAccountLinkedToABudgetIsStoredBesideTheFirst()
+        Client.Run(AddressOf BudgetAccountsScenario)
+    End Sub
+
+    Private Shared Sub BudgetAccountsScenario()
+        Dim head As New bBudgetMaster With {.BudgetName = "TRAVEL", .Opr = 1, .EntryDate = #12/14/2026#}
+        Dim headId As Integer = head.GetNextAutoNo()
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim link As New bBudgetAccounts With {.BudgetId = headId, .AcNo = 9999001001602}
+        Assert.True(link.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        link.AcNo = 9999001001603
+        Assert.True(link.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim stored As DataTable = New bBudgetAccounts().GetList(headId)
+        Assert.Equal({9999001001602.0, 9999001001603.0}, stored.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).OrderBy(Function(a) a).ToArray())
+    End Sub
+
     ' A KPI's value for one factor is shown and the next factor is added from it: the shown one stays
     ' as it was. A value then saved for the first factor on a fresh object is stored as set.
     <Fact>
