@@ -1883,7 +1883,7 @@ Partial Public Class bAcClosing : Inherits BusinessCommon
                     End If
                 End With
                 dtAcclosing = oAcClosingData.GetRecord(pAcNo, "")
-                dtAcclosing.Rows(0)("Status") = AccountStatusEnum.AccountClosed
+                dtAcclosing.Rows(0)("Status") = dtAcclosing.Rows(0)("OldStatus")
                 ' 9 matches the rejection mark set on the account at 1676.
                 dtAcclosing.Rows(0)("IsClosingAuthorised") = 9
                 dtAcclosing.Rows(0)("ClosingSupervisor") = pnSpr

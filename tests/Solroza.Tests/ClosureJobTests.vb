@@ -5,8 +5,9 @@ Imports Solroza.Banking.CBS.Enums
 ' J25 account closure, run as the client runs it on the SQL Server stand-in: two SB accounts of
 ' branch 1001, each credited 1000 from a GL head; the first closed by cash, the second by transfer to
 ' the head (a transfer to itself refused), each closing passed by the checker: status closed and
-' balance 0. An SB account marked inactive to 31-Dec (an end before the working date refused), the
-' marking passed, then marked for reversal and the reversal passed: the account is regular again.
+' balance 0; a third closing rejected leaves the account as it was. An SB account marked inactive
+' to 31-Dec (an end before the working date refused), the marking passed, then marked for reversal
+' and the reversal passed: the account is regular again.
 ' An SB account of branch 1001 moved to the second savings type (11, 25_closure.sql) under the same serial.
 Public Class ClosureJobTests
 
@@ -48,6 +49,31 @@ Public Class ClosureJobTests
             Assert.Equal(1S, closed.IsClosingAuthorised)
             Assert.Equal(0D, closed.AccountMaster.ClearBalance)
         Next
+    End Sub
+
+    ' A closing by transfer rejected by the checker: the account and its closing record both go back
+    ' to the status the account had before.
+    <Fact>
+    Public Sub ARejectedClosingLeavesTheAccountOpen()
+        Client.Run(AddressOf RejectedClosingScenario)
+    End Sub
+
+    Private Shared Sub RejectedClosingScenario()
+        CreatePostingProcedures()
+        OpenHead(Head, "J25 CLOSING SETTLEMENTS")
+        SetPassingLimit(9, 100000D)
+        Dim supervisor As Integer = Checker()
+        Dim acno As Double = OpenSb("NEHA NAIR", supervisor)
+        Dim before As New bAccounts
+        Assert.True(before.GetRecord(acno))
+        Dim trf As bAcClosing = Closing(acno)
+        Assert.True(trf.MarkAcAsClose(1001, 3, Head, 1000D - trf.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), trf.ErrorStr)
+        Dim reject As New bAcClosing
+        Assert.True(reject.PassReject(supervisor, acno, EnumClass.TransactionPassRejectEnum.Reject, 3), reject.ErrorStr)
+        Dim open As New bAccounts
+        Assert.True(open.GetRecord(acno))
+        Assert.Equal(before.Status, open.Status)
+        Assert.Equal(CInt(before.Status), CInt(New Db().Scalar("SELECT ISNULL(Status, 0) FROM AcClosing WHERE AcNo = " & acno)))
     End Sub
 
     <Fact>
