@@ -886,7 +886,7 @@ Public Class bAcTypeTransfer
 
 
     ''' <summary>
-    ''' Every statement matches rows on FromAcNo and writes the value built into the string into
+    ''' Every statement matches rows on FromAcNo and writes the BranchCode property into their
     ''' BranchCode. The properties must be set first. Each statement runs on its own, row counts are
     ''' ignored, and a throw leaves the earlier tables already changed.
     ''' </summary>
@@ -896,256 +896,256 @@ Public Class bAcTypeTransfer
         Dim mSQLString As String
         Try
 
-            mSQLString = "Update AccountCodes set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update AccountCodes set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update AccountMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update AccountMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Accounts set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Accounts set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update AdvanceCheques set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update AdvanceCheques set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Balances set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Balances set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update bctttransactions set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update bctttransactions set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update BillsLimit set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update BillsLimit set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update billslimithistory set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update billslimithistory set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBook set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBook set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBookNotAllowACMst set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBookNotAllowACMst set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBookRequest set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBookRequest set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBookStockTrnBr set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBookStockTrnBr set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBookStockTrnHO set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBookStockTrnHO set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ChequeBookStockTrns set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ChequeBookStockTrns set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ClearingSlipBooking set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ClearingSlipBooking set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ClearingTransactions set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ClearingTransactions set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CurrencyChestMast set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CurrencyChestMast set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerCardAccess set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerCardAccess set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerCardRequest set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerCardRequest set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerCards set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerCards set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerInwardChqTrn set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerInwardChqTrn set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerPISDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerPISDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update CustomerSharesDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update CustomerSharesDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update DisbursementSchedule set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update DisbursementSchedule set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update DocumentNotRecvLog set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update DocumentNotRecvLog set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update DocumentReceiveMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update DocumentReceiveMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ECSMandate set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ECSMandate set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update FDODActivation set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update FDODActivation set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update ForwardBooking set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update ForwardBooking set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update FrozenLimit set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update FrozenLimit set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Guardian set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Guardian set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update iNPAAcMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update iNPAAcMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update iNPAProjectedAcMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update iNPAProjectedAcMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InspectionTransaction set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InspectionTransaction set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceMasterEntry set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceMasterEntry set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceSlabDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceSlabDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceSlabDtl set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceSlabDtl set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InsuranceSlabDtlEntry set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InsuranceSlabDtlEntry set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update IntAppliedDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update IntAppliedDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InterestPaymentDetail set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InterestPaymentDetail set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InterestProjection set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InterestProjection set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update IntRateMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update IntRateMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Introducer set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Introducer set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update InwardReturn set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update InwardReturn set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update jointnames set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update jointnames set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Lien set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Lien set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LimitAccount set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LimitAccount set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LimitReviewTrn set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LimitReviewTrn set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LoanAdvRecovery set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LoanAdvRecovery set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update loandetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update loandetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LoanRebate set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LoanRebate set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LoanReference set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LoanReference set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update LoanRepaymentsSchedule set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update LoanRepaymentsSchedule set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Nominees set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Nominees set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update obc set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update obc set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update occ set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update occ set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update OutwardReturn set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update OutwardReturn set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PassBook set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PassBook set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PDC set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PDC set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PDCTransaction set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PDCTransaction set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PendingCharges set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PendingCharges set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PowerOfAttorney set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PowerOfAttorney set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update PPFMASTER set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update PPFMASTER set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update RateMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update RateMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Remarks set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Remarks set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SafeCustody set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SafeCustody set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SecurityChgRegHistory set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SecurityChgRegHistory set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SecurityData set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SecurityData set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SecurityDataHistory set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SecurityDataHistory set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SecurityDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SecurityDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Signatories set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Signatories set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update Signatures set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update Signatures set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SolvencyCertificate set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SolvencyCertificate set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update StockTransaction set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update StockTransaction set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update StopPayment set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update StopPayment set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SubsidyDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SubsidyDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SubsidyRecDetails set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SubsidyRecDetails set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update SuretyAccount set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update SuretyAccount set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update TDLink set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update TDLink set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update TDSCorrectionQueue set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update TDSCorrectionQueue set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update TDSMaster set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update TDSMaster set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
-            mSQLString = "Update TDSProjection set BranchCode = " & CStr(mvarToAcNo) & " where Acno = " & CStr(mvarFromAcno)
+            mSQLString = "Update TDSProjection set BranchCode = " & CStr(mvarBranchCode) & " where Acno = " & CStr(mvarFromAcno)
             mRetVal = Data.UpdateOtherTables(mSQLString)
 
             ' Exit Sub here only skips the catch block; the sub would end the same way without it.

@@ -127,8 +127,9 @@ INSERT INTO AccountType (Code, CurrencyCode, BaseType, AccountName, AlphaCode, F
   (11, 'INR', 2, 'SAVINGS BANK STAFF', 'SBS', 1, 1000000, 1000000, 1000000, 1000000)
 GO
 
--- What the transfer repoints from the old number to the new (bAcTypeTransfer.UprateOtherTables):
--- the columns other areas' tables lack, and the tables no area has made, with the columns it names.
+-- What the transfer repoints from the old number to the new (bAcTypeTransfer.UprateOtherTables, and
+-- UpdateBrCodeTables the branch code): the columns other areas' tables lack, and the tables no area
+-- has made, with the columns they name.
 ALTER TABLE AccountMaster ADD FlexiAcNo numeric(18,0)
 GO
 ALTER TABLE Customer ADD RefAcno numeric(18,0)
@@ -143,7 +144,7 @@ IF OBJECT_ID('BuyerLimit') IS NULL CREATE TABLE BuyerLimit (Acno numeric(18,0))
 GO
 IF OBJECT_ID('CallBackAccountHistory') IS NULL CREATE TABLE CallBackAccountHistory (Acno numeric(18,0))
 GO
-IF OBJECT_ID('ChequeBookStockTrns') IS NULL CREATE TABLE ChequeBookStockTrns (AcNo numeric(18,0))
+IF OBJECT_ID('ChequeBookStockTrns') IS NULL CREATE TABLE ChequeBookStockTrns (AcNo numeric(18,0), BranchCode int)
 GO
 IF OBJECT_ID('DocumentReceiveMaster') IS NULL CREATE TABLE DocumentReceiveMaster (Acno numeric(18,0))
 GO
@@ -177,7 +178,11 @@ IF OBJECT_ID('IBBeneficiaryAccounts') IS NULL CREATE TABLE IBBeneficiaryAccounts
 GO
 IF OBJECT_ID('InsuranceMasterEntry') IS NULL CREATE TABLE InsuranceMasterEntry (Acno numeric(18,0))
 GO
+ALTER TABLE InsuranceMasterEntry ADD BranchCode int
+GO
 IF OBJECT_ID('InsuranceSlabDtlEntry') IS NULL CREATE TABLE InsuranceSlabDtlEntry (Acno numeric(18,0))
+GO
+ALTER TABLE InsuranceSlabDtlEntry ADD BranchCode int
 GO
 IF OBJECT_ID('InterestPaymentDetail') IS NULL CREATE TABLE InterestPaymentDetail (PayToAcno numeric(18,0))
 GO

@@ -9,6 +9,7 @@ Imports Solroza.Banking.CBS.Enums
 ' to 31-Dec (an end before the working date refused), the marking passed, then marked for reversal
 ' and the reversal passed: the account is regular again.
 ' An SB account of branch 1001 moved to the second savings type (11, 25_closure.sql) under the same serial.
+' An account's rows moved to another branch and back.
 Public Class ClosureJobTests
 
     Private Const Head As Double = 9999001002501
@@ -149,6 +150,27 @@ Public Class ClosureJobTests
         Assert.True(closed.GetRecord(old))
         Assert.Equal(EnumClass.AccountStatusEnum.AccountClosed, closed.Status)
         Assert.Equal(0D, closed.AccountMaster.ClearBalance)
+    End Sub
+
+    ' An account's rows moved to another branch and back: the account takes each branch's code.
+    <Fact>
+    Public Sub AnAccountIsMovedToAnotherBranch()
+        Client.Run(AddressOf BranchMoveScenario)
+    End Sub
+
+    Private Shared Sub BranchMoveScenario()
+        CopyBranch(1025, "J25 BRANCH", "J1025")
+        Dim acno As Double = OpenAccountAt(Br, "LATHA MENON")
+        Dim move As New bAcTypeTransfer With {.BranchCode = 1025, .FromAcNo = acno, .ToAcNo = acno}
+        move.UpdateBrCodeTables()
+        Dim moved As New bAccounts
+        Assert.True(moved.GetRecord(acno))
+        Assert.Equal(1025, moved.BranchCode)
+        move.BranchCode = Br
+        move.UpdateBrCodeTables()
+        Dim back As New bAccounts
+        Assert.True(back.GetRecord(acno))
+        Assert.Equal(Br, back.BranchCode)
     End Sub
 
     ' A closing request as the client fills it: the account, the working date and the charges.
