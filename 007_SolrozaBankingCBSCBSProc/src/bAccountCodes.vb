@@ -550,6 +550,10 @@ Partial Public Class bAccountCodes
                     bDataChanged = True
                     objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Industry", pIndustry, "Old Industry : " & gStatisticsDescr(iEnumClass.spStatictics.Industry, pIndustry), Industry, "New Industry : " & gStatisticsDescr(iEnumClass.spStatictics.Industry, Industry), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
+                If pRefinance <> Refinance Then
+                    bDataChanged = True
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Refinance", pRefinance, "Old Refinance Code : " & gStatisticsDescr(iEnumClass.spStatictics.Refinance, pRefinance), Refinance, "New Refinance Code : " & gStatisticsDescr(iEnumClass.spStatictics.Refinance, Refinance), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                End If
                 If pHealth <> Health Then
                     bDataChanged = True
                     objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "Health", pHealth, "Old Health Code : " & gStatisticsDescr(iEnumClass.spStatictics.Health, pHealth), Health, "New Health Code : " & gStatisticsDescr(iEnumClass.spStatictics.Health, Health), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)

@@ -150,4 +150,27 @@ Public Class ChartJobTests
         Next
     End Sub
 
+    ' A head's refinance code changed on its statistical codes: the change is seen and logged with the
+    ' old and new code.
+    <Fact>
+    Public Sub J04_AChangedRefinanceCodeIsLogged()
+        Client.Run(AddressOf RefinanceScenario)
+    End Sub
+
+    Private Shared Sub RefinanceScenario()
+        Const head As Double = 9999001000401
+        OpenHead(head, "J04 REFINANCE HEAD")
+        Dim codes As New bAccountCodes
+        Assert.True(codes.GetRecord(head))
+        Dim old As Short = codes.Refinance
+        codes.AddEdit = AcAddEditEnum.Modify : codes.lngUserID = 1
+        codes.Refinance = CShort(old + 1)
+        Assert.True(codes.InsertUpdateRecord(DataUpdateEnum.Update))
+        Assert.True(codes.bDataChanged)
+        Dim hist As DataTable = New bChangeHistory().GetListByBatchId(codes.iBatchID, 1001)
+        Assert.Equal(1, hist.Rows.Count)
+        Assert.Equal(CInt(old), CInt(hist.Rows(0)("OldValue")))
+        Assert.Equal(old + 1, CInt(hist.Rows(0)("NewValue")))
+    End Sub
+
 End Class
