@@ -250,8 +250,8 @@ SkipIBTrnLmtRec:
                     ' The head office working date is used when no activation date was fetched,
                     ' for example outside activation or with no accounts.
                     If IsDateNull(lActDate) Then lActDate = lCust.gWorkingDateOfHO()
-                    Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "EBankAllowed", 0, _
-                                        "Old Status : " & "In Active", 1, "New Status : " & "Active ", _
+                    Call New bChangeHistory().AddChanges(lCust.BranchCode, lChangeCtr, "Customer", "EBankAllowed", lCust.EBankAllowed, _
+                                        "Old Status : " & IIf(lCust.EBankAllowed = 1, "Active ", "In Active"), pEBankAllowed, "New Status : " & IIf(pEBankAllowed = 1, "Active ", "In Active"), _
                                         lCust.Code, 0, lActDate, iOpr, iSpr, 1, 0, DBNull.Value, lCust.Code, 0, Nothing, Nothing)
                 End If
                 If bFromActivationMDL Then  'Make Entry in Customer-Changes Log table.

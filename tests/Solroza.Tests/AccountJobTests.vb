@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' holder who is the account's own customer refused. The first account, credited 1000 by a transfer
 ' from a GL head, takes a lien of 400 (one over the rest refused); credited 10 lakh more, it takes on its
 ' opening day a debit of 10 lakh, not one over; then a stop payment on two cheque leaves, and a change of
-' its account master written to the change history.
+' its account master written to the change history. A customer's internet banking withdrawn, logged as
+' withdrawn.
 Public Class AccountJobTests
 
     <Fact>
@@ -286,6 +287,27 @@ Public Class AccountJobTests
         Assert.True(cr.InsertUpdateRecord(), cr.ErrorStr)
         Dim autho As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
         Assert.True(autho.PassTransferBatch(EnumClass.TransactionPassRejectEnum.Pass, dr.ScrollID, 1001), autho.ErrorStr)
+    End Sub
+
+    ' Internet banking withdrawn on the activation screen from a customer who had it: the customer's
+    ' change log shows the switch from active to inactive.
+    <Fact>
+    Public Sub WithdrawnInternetBankingIsLoggedAsWithdrawn()
+        Client.Run(AddressOf EBankScenario)
+    End Sub
+
+    Private Shared Sub EBankScenario()
+        Dim cust As Integer = NewCustomer(1001, "VINOD KUMAR")
+        Dim db As New Db()
+        db.Execute("UPDATE Customer SET EBankAllowed = 1 WHERE Code = " & cust)
+        Dim ac As New bAccounts With {.CustIBPrefUserID = "J06EB" & cust}
+        Assert.True(ac.UpdateInternetBankingDetails(cust, 1, 2, "", True))
+        Dim names As New bChangeHistory
+        Dim log As DataTable = db.Table("SELECT OldValue, NewValue FROM ChangeHistory WHERE Acno = " & cust & " AND TableCode = " &
+            names.GetTableCode("Customer") & " AND FieldCode = " & names.GetFieldCode("Customer", "EBankAllowed"))
+        Assert.Equal(1, log.Rows.Count)
+        Assert.Equal(1, CInt(log.Rows(0)("OldValue")))
+        Assert.Equal(0, CInt(log.Rows(0)("NewValue")))
     End Sub
 
 End Class
