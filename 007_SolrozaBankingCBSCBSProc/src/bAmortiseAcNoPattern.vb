@@ -257,7 +257,6 @@ Public Class bAmortiseAcNoPattern
             End If
             If rsTemp.Rows.Count = 0 Then
                 mvarIsValid = False
-                Exit Function
             Else
                 ' A record with Status 9 counts as not active. A NULL status counts as active.
                 If Not IsDBNull(rsTemp.Rows(0)("Status")) Then
@@ -283,6 +282,7 @@ Public Class bAmortiseAcNoPattern
                     Exit Function
                 End If
             End If
+            IsValid = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsValid", gModuleName)
         End Try

@@ -385,3 +385,20 @@ CREATE TABLE IntApplyAcknowledgement (
   PRIMARY KEY (AutoNo)
 )
 GO
+
+-- The amortisation pattern an account follows (bAmortiseAcNoPattern, dAmortiseAcNoPattern; Status 9
+-- marks a pattern no longer active).
+IF OBJECT_ID('AmortiseAcNoPattern') IS NULL
+CREATE TABLE AmortiseAcNoPattern (
+  Auto int NOT NULL,
+  AcNo numeric(18,0),
+  Operator int,
+  Supervisor int,
+  NodeId int,
+  AuthoNodeId int,
+  Status smallint,
+  IsAuthorised smallint,
+  PatternNo smallint,
+  PRIMARY KEY (Auto)
+)
+GO

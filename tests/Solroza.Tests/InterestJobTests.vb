@@ -9,6 +9,7 @@ Imports Solroza.Banking.CBS.Enums
 ' stored on the account (party effect), then applied to each account (bIntApply.ApplyIntForAcNo) by an
 ' interest-applied voucher (type 1010). Then a cash-credit account's debit interest, worked out and
 ' applied, which also enters it in the account's interest master (bIntApply.fTrsfDataToInterestMaster).
+' An account's amortisation pattern checked before entry and change (bAmortiseAcNoPattern.IsValid).
 Public Class InterestJobTests
 
     Private Const FundHead As Double = 1019999001801
@@ -187,6 +188,26 @@ Public Class InterestJobTests
         If t.InterestPaidAccount = PaidHead Then Return
         t.InterestPaidAccount = PaidHead
         Assert.True(t.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+    End Sub
+
+    ' An account's amortisation pattern checked before it is entered and before it is changed: with no
+    ' pattern the entry passes and the change is refused; with one stored the change passes.
+    <Fact>
+    Public Sub AnAmortisationPatternIsCheckedBeforeEntryAndChange()
+        Client.Run(AddressOf AmortisePatternScenario)
+    End Sub
+
+    Private Shared Sub AmortisePatternScenario()
+        Const NewAc As Double = 1019999001811, StoredAc As Double = 1019999001812
+        Assert.True(New bAmortiseAcNoPattern With {.Acno = NewAc}.IsValid(1))
+        Dim change As New bAmortiseAcNoPattern With {.Acno = NewAc}
+        Assert.False(change.IsValid(2))
+        Assert.Equal(change.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0023") & "|", change.ErrorStr)
+        Dim db As New Db()
+        If CInt(db.Scalar("SELECT COUNT(*) FROM AmortiseAcNoPattern WHERE AcNo = " & StoredAc)) = 0 Then
+            db.Execute("INSERT INTO AmortiseAcNoPattern (Auto, AcNo, PatternNo) VALUES (" & db.GetNextAutoNo("AmortiseAcNoPattern") & ", " & StoredAc & ", 1)")
+        End If
+        Assert.True(New bAmortiseAcNoPattern With {.Acno = StoredAc}.IsValid(2))
     End Sub
 
 End Class
