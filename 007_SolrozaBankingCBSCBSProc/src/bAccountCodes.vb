@@ -510,8 +510,9 @@ Partial Public Class bAccountCodes
 
 
                 ' Each differing code adds one history entry. It holds the old and new code, their
-                ' descriptions from gStatisticsDescr, the branch working date and the user, and is
-                ' tagged for screen verification. All entries of one save share iBatchID.
+                ' descriptions from gStatisticsDescr (the risk score and category are described by
+                ' their value), the branch working date and the user, and is tagged for screen
+                ' verification. All entries of one save share iBatchID.
                 If pPassingIndicator <> PassingIndicator Then
                     ' bDataChanged is only ever set True here, never cleared. Once any change has
                     ' been seen it stays True for the life of the instance.
@@ -606,6 +607,14 @@ Partial Public Class bAccountCodes
                 If pRelWithDirector <> RelWithDirector Then
                     bDataChanged = True
                     objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "RelWithDirector", pRelWithDirector, "Old Rel With Director : " & gStatisticsDescr(iEnumClass.spStatictics.RelationWithDirector, pRelWithDirector), RelWithDirector, "New Rel With Director : " & gStatisticsDescr(iEnumClass.spStatictics.RelationWithDirector, RelWithDirector), Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                End If
+                If pRiskScore <> RiskScore Then
+                    bDataChanged = True
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "RiskScore", pRiskScore, "Old Risk Score : " & pRiskScore, RiskScore, "New Risk Score : " & RiskScore, Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
+                End If
+                If pRiskCategory <> RiskCategory Then
+                    bDataChanged = True
+                    objHist.AddChanges(BranchCode, iBatchID, "AccountCodes", "RiskCategory", pRiskCategory, "Old Risk Category : " & pRiskCategory, RiskCategory, "New Risk Category : " & RiskCategory, Acno, 0, dtWorkingDate, lngUserID, 0, 0, 0, DBNull.Value, Acno, 0, AccountOpeningProcessEnum.ScreenVerification, Nothing)
                 End If
 
 

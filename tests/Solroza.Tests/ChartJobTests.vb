@@ -150,8 +150,8 @@ Public Class ChartJobTests
         Next
     End Sub
 
-    ' A head's refinance code changed on its statistical codes: the change is seen and logged with the
-    ' old and new code.
+    ' A head's refinance code, risk score and risk category changed on its statistical codes: each change
+    ' is seen and logged, the refinance code with its old and new code.
     <Fact>
     Public Sub J04_AChangedRefinanceCodeIsLogged()
         Client.Run(AddressOf RefinanceScenario)
@@ -164,11 +164,11 @@ Public Class ChartJobTests
         Assert.True(codes.GetRecord(head))
         Dim old As Short = codes.Refinance
         codes.AddEdit = AcAddEditEnum.Modify : codes.lngUserID = 1
-        codes.Refinance = CShort(old + 1)
+        codes.Refinance = CShort(old + 1) : codes.RiskScore += 5 : codes.RiskCategory = CShort(codes.RiskCategory Mod 3 + 1)
         Assert.True(codes.InsertUpdateRecord(DataUpdateEnum.Update))
         Assert.True(codes.bDataChanged)
         Dim hist As DataTable = New bChangeHistory().GetListByBatchId(codes.iBatchID, 1001)
-        Assert.Equal(1, hist.Rows.Count)
+        Assert.Equal(3, hist.Rows.Count)
         Assert.Equal(CInt(old), CInt(hist.Rows(0)("OldValue")))
         Assert.Equal(old + 1, CInt(hist.Rows(0)("NewValue")))
     End Sub
