@@ -34,7 +34,7 @@ Public Class dAmortiseAcNoPattern
                     nextNo += 1
                 End If
             Next
-            UpdateDataTable(dt, True)
+            InsertUpdateRecord = UpdateDataTable(dt, True)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "InsertUpdateRecord", gModuleName, True)
         End Try

@@ -191,7 +191,8 @@ Public Class InterestJobTests
     End Sub
 
     ' An account's amortisation pattern checked before it is entered and before it is changed: with no
-    ' pattern the entry passes and the change is refused; with one stored the change passes.
+    ' pattern the entry passes and the change is refused; with one saved (the save reports success) the
+    ' change passes.
     <Fact>
     Public Sub AnAmortisationPatternIsCheckedBeforeEntryAndChange()
         Client.Run(AddressOf AmortisePatternScenario)
@@ -205,7 +206,7 @@ Public Class InterestJobTests
         Assert.Equal(change.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0023") & "|", change.ErrorStr)
         Dim db As New Db()
         If CInt(db.Scalar("SELECT COUNT(*) FROM AmortiseAcNoPattern WHERE AcNo = " & StoredAc)) = 0 Then
-            db.Execute("INSERT INTO AmortiseAcNoPattern (Auto, AcNo, PatternNo) VALUES (" & db.GetNextAutoNo("AmortiseAcNoPattern") & ", " & StoredAc & ", 1)")
+            Assert.True(New bAmortiseAcNoPattern With {.Acno = StoredAc, .PatternNo = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         End If
         Assert.True(New bAmortiseAcNoPattern With {.Acno = StoredAc}.IsValid(2))
     End Sub
