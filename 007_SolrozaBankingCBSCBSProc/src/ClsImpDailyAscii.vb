@@ -113,6 +113,8 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
             ImportReports = New DataTable
             DailyAsciiImpLogObj = New bDailyAsciiImpLog
             ASCIIFileName = FileName
+            ' The record buffer holds vintRecLen characters, so each FileGet reads that many.
+            ArrRecord(27) = Space(vintRecLen)
             WLen = Len(ArrRecord(27).ToString)
             DistributionRec = Nothing
 
@@ -160,7 +162,7 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
             FailedRecCnt = 0
             DistributionRec = DailyDepositTrans.GetDistributionListForAgent(AgentCode, CDate(TrnDate), 0, 0)
             While Not EOF(FileFreeNo)
-                FileGet(FileFreeNo, ArrRecord(27).ToString)
+                FileGet(FileFreeNo, ArrRecord(27), , True)
 
                 FailedRecCnt = RecCnt
                 ' Layout is columns 1-10 date, 11-16 account serial, 17-20 amount. Lines with an
@@ -177,8 +179,8 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
                             Next
                             AC = AC & Trim(Mid(ArrRecord(27).ToString, 11, 6))
                             ''************************New Code for matching record
-                            While DistributionRec.Rows.Count > 0
-                                If CDbl(DistributionRec.Rows(0)("AcNo")) = AC Then
+                            For Each rwDist As DataRow In DistributionRec.Rows
+                                If CDbl(rwDist("AcNo")) = AC Then
                                     dr = ImportReports.NewRow
                                     dr("BranchCode") = BranchId
                                     dr("AcNo") = AC
@@ -186,12 +188,12 @@ Public Class ClsImpDailyAscii : Inherits BusinessCommon
                                     ' type.
                                     dr("TransAmt") = Mid(ArrRecord(27).ToString, 17, 4)
                                     ' One thirtieth of the installment, e.g. 900 gives 30.
-                                    dr("InstAmt") = CDbl(DistributionRec.Rows(0)("InstallmentAmount")) / 30
+                                    dr("InstAmt") = CDbl(rwDist("InstallmentAmount")) / 30
                                     dr("AgentCode") = AgentCode
                                     dr("WDate") = TrnDate
                                     ImportReports.Rows.Add(dr)
                                 End If
-                            End While
+                            Next
 
 
                             UnProcessedRecCnt += 1

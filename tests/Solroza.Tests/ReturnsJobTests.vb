@@ -133,6 +133,25 @@ Public Class ReturnsJobTests
         Assert.Equal(95000.0, added.CurrYearApprovedBudget)
     End Sub
 
+    ' A budget head linked to one ledger account, then to a second by the same screen object: both
+    ' links are stored.
+    <Fact>
+    Public Sub ASecondAccountLinkedToABudgetIsStoredBesideTheFirst()
+        Client.Run(AddressOf BudgetAccountsScenario)
+    End Sub
+
+    Private Shared Sub BudgetAccountsScenario()
+        Dim head As New bBudgetMaster With {.BudgetName = "TRAVEL", .Opr = 1, .EntryDate = #12/14/2026#}
+        Dim headId As Integer = head.GetNextAutoNo()
+        Assert.True(head.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim link As New bBudgetAccounts With {.BudgetId = headId, .AcNo = 9999001001602}
+        Assert.True(link.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        link.AcNo = 9999001001603
+        Assert.True(link.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim stored As DataTable = New bBudgetAccounts().GetList(headId)
+        Assert.Equal({9999001001602.0, 9999001001603.0}, stored.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("AcNo"))).OrderBy(Function(a) a).ToArray())
+    End Sub
+
     ' A KPI's value for one factor is shown and the next factor is added from it: the shown one stays
     ' as it was. A value then saved for the first factor on a fresh object is stored as set.
     <Fact>
@@ -520,6 +539,43 @@ Public Class ReturnsJobTests
         Dim doc = New bALM().GetALMReport(has, WorkingDate, repNo, 0, "", "", "", "", "", "", "BANK", "HO", "CITY", WorkingDate, "admin", 3)
         Assert.True(has)
         Assert.Equal({"TERM DEPOSITS", "RECURRING DEPOSITS"}, DirectCast(doc.DataSource, DataTable).Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Description"))).ToArray())
+    End Sub
+
+    ' A balance-sheet subgroup entered, then renamed from a fresh screen that sets the stored keys and
+    ' the new name: the new name is saved.
+    <Fact>
+    Public Sub ASubgroupRenamedFromAFreshScreenKeepsTheNewName()
+        Client.Run(AddressOf SubGroupRenameScenario)
+    End Sub
+
+    Private Shared Sub SubGroupRenameScenario()
+        Dim entered As New bBalanceSheetSubGroupMst With {.GroupID = 9341, .Descr = "J34 CASH IN HAND"}
+        Assert.True(entered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim screen As New bBalanceSheetSubGroupMst With {.Auto = entered.Auto, .GroupID = 9341, .SubGroupCode = entered.SubGroupCode,
+                                                         .IndexID = entered.IndexID, .Descr = "J34 CASH AND BANK"}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim back As New bBalanceSheetSubGroupMst
+        Assert.True(back.GetRecord(9341, entered.SubGroupCode))
+        Assert.Equal("J34 CASH AND BANK", back.Descr)
+    End Sub
+
+    ' A balance-sheet subgroup entry without a schedule number, loaded and saved again, keeps no schedule number.
+    <Fact>
+    Public Sub ASubgroupEntryWithoutAScheduleIsSavedAgainWithoutOne()
+        Client.Run(AddressOf SubGrpEntryScheduleScenario)
+    End Sub
+
+    Private Shared Sub SubGrpEntryScheduleScenario()
+        Dim entered As New bBalanceSheetSubGrpEntry With {.GroupID = 9342, .Descr = "J34 RESERVES"}
+        Assert.True(entered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim code As Object = Rows("select max(SubGroupCode) from BalanceSheetSubGrpEntry where GroupID = 9342").Rows(0)(0)
+        Dim screen As New bBalanceSheetSubGrpEntry
+        Assert.True(screen.GetRecord(9342, CLng(code)))
+        screen.Descr = "J34 GENERAL RESERVES"
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim saved As DataRow = Rows("select Descr, ScheduleNo from BalanceSheetSubGrpEntry where GroupID = 9342 and SubGroupCode = " & code).Rows(0)
+        Assert.Equal("J34 GENERAL RESERVES", saved("Descr"))
+        Assert.True(IsDBNull(saved("ScheduleNo")))
     End Sub
 
     Private Const AlmHead As Double = 9999001003401
