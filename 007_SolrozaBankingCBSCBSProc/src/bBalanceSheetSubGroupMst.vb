@@ -188,7 +188,6 @@ Public Class bBalanceSheetSubGroupMst
             ' With no table loaded, the stored row is fetched first. The properties keep the
             ' values the caller set.
             If rsMain Is Nothing Then
-                rsMain = New DataTable
                 rsMain = obj.GetRecord(GroupID, SubGroupCode, "")
             End If
             If UpdateMode = Solroza.Banking.CBS.Enums.EnumClass.DataUpdateEnum.Insert Then

@@ -181,7 +181,6 @@ Public Class bBalances
             ' Loads the stored row for the current Acno and TrnDate, so set both before saving on
             ' a fresh object. The properties keep the values the caller set.
             If rsMain Is Nothing Then
-                rsMain = New DataTable
                 rsMain = objDBalances.GetRecord(Acno, TrnDate)
             End If
             ' FillRs always writes into Rows(0). The row added here is the one filled only when
