@@ -135,7 +135,8 @@ Public Class ChargesJobTests
     End Sub
 
     ' The grade's savings charges copied to current accounts (11) are set for type 11, the savings ones
-    ' kept (the copy taken off after).
+    ' kept; the copied charge passed by the supervisor reads back authorised by him and passed (the copy
+    ' taken off after).
     <Fact>
     Public Sub AGradesChargesCopiedToAnotherTypeAreSetForThatType()
         Client.Run(AddressOf CopyScenario)
@@ -154,29 +155,6 @@ Public Class ChargesJobTests
             Assert.True(copy.CopyEntries(grade, grade, "INR", "INR", 10, 11))
             Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 11, chg))
             Assert.True(New bBrGradeAcTypeCharges().GetRecord(grade, 10, chg))
-        Finally
-            copy.CancelCopyEntries(grade, 11)
-        End Try
-    End Sub
-
-    ' The grade's charge copied to another account type is passed by the supervisor: it reads back
-    ' authorised by him and passed.
-    <Fact>
-    Public Sub AGradesChargeForAnAccountTypeIsPassed()
-        Client.Run(AddressOf PassScenario)
-    End Sub
-
-    Private Shared Sub PassScenario()
-        FourDigitBranch(Br, "J23 BRANCH")
-        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
-        OpenHead(TaxHead, "J23 SERVICE TAX", Br)
-        ChequeBookCharge()
-        Dim branch As New bBranchMaster
-        Assert.True(branch.GetRecord(Br))
-        Dim grade As Short = CShort(Val(branch.BranchGrade)), chg As Short = EnumCharges.ChargesEnum.chgChequebookIssueCharges
-        Dim copy As New bBrGradeAcTypeCharges
-        Try
-            Assert.True(copy.CopyEntries(grade, grade, "INR", "INR", 10, 11))
             Assert.True(New bBrGradeAcTypeCharges().PassReject(2, grade, 11, chg, EnumClass.TransactionPassRejectEnum.Pass))
             Dim back As New bBrGradeAcTypeCharges
             Assert.True(back.GetRecord(grade, 11, chg))
@@ -314,7 +292,8 @@ Public Class ChargesJobTests
         Assert.Equal(2, New bCommission().GetList(occ, "J23 TWO SLABS").Rows.Count)
     End Sub
 
-    ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5.
+    ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5. The add-on's
+    ' rate then edited on a fresh object, its codes set and nothing loaded: its own row takes the new rate.
     <Fact>
     Public Sub AFlatServiceTaxWithAnAddOnItemIsWorkedOut()
         Client.Run(AddressOf FlatTaxScenario)
@@ -332,25 +311,6 @@ Public Class ChargesJobTests
         Assert.True(addOn.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim info As String = ""
         Assert.Equal(5D, New bChargeCalc().GetServicetax(taxHd.Code, tp.PatternCode, IncomeHead, WorkingDate, 100D, info))
-    End Sub
-
-    ' An add-on item's rate edited on a fresh object, its codes set and nothing loaded: the item's
-    ' own row takes the new rate.
-    <Fact>
-    Public Sub AnAddOnItemsRateIsEditedWithoutLoadingItFirst()
-        Client.Run(AddressOf AddOnEditScenario)
-    End Sub
-
-    Private Shared Sub AddOnEditScenario()
-        Dim taxHd As New bsTaxMaster With {.Descr = "J23 EDITED TAX", .GlAcNo = TaxHead}
-        Assert.True(taxHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Dim addOnHd As New bsTaxMaster With {.Descr = "J23 EDITED ADD-ON", .GlAcNo = TaxHead}
-        Assert.True(addOnHd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Dim tp As New STaxPatterns With {.TaxCode = taxHd.Code, .PatternName = "J23 EDITED", .ValidFrom = WorkingDate,
-            .ValidTo = #12/31/2099#, .FromRS = 0, .ToRS = 1000000D, .Percentage = 10}
-        Assert.True(tp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
-        Assert.True(New TaxAddOns With {.TaxCode = taxHd.Code, .PatternCode = tp.PatternCode, .TaxAddONItemCode = addOnHd.Code,
-            .Rate_Renamed = 2D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New TaxAddOns With {.TaxCode = taxHd.Code, .PatternCode = tp.PatternCode, .TaxAddONItemCode = addOnHd.Code,
             .Rate_Renamed = 3D}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim stored As New TaxAddOns

@@ -50,31 +50,20 @@ Public Class ClosureJobTests
             Assert.Equal(1S, closed.IsClosingAuthorised)
             Assert.Equal(0D, closed.AccountMaster.ClearBalance)
         Next
-    End Sub
 
-    ' A closing by transfer rejected by the checker: the account and its closing record both go back
-    ' to the status the account had before.
-    <Fact>
-    Public Sub ARejectedClosingLeavesTheAccountOpen()
-        Client.Run(AddressOf RejectedClosingScenario)
-    End Sub
-
-    Private Shared Sub RejectedClosingScenario()
-        CreatePostingProcedures()
-        OpenHead(Head, "J25 CLOSING SETTLEMENTS")
-        SetPassingLimit(9, 100000D)
-        Dim supervisor As Integer = Checker()
-        Dim acno As Double = OpenSb("NEHA NAIR", supervisor)
+        ' A third closing by transfer rejected by the checker: the account and its closing record both go
+        ' back to the status the account had before.
+        Dim rejected As Double = OpenSb("NEHA NAIR", supervisor)
         Dim before As New bAccounts
-        Assert.True(before.GetRecord(acno))
-        Dim trf As bAcClosing = Closing(acno)
-        Assert.True(trf.MarkAcAsClose(1001, 3, Head, 1000D - trf.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), trf.ErrorStr)
+        Assert.True(before.GetRecord(rejected))
+        Dim third As bAcClosing = Closing(rejected)
+        Assert.True(third.MarkAcAsClose(1001, 3, Head, 1000D - third.ClosingCharges, 0, WorkingDate, 1, False, 1, 0, False, "", 3), third.ErrorStr)
         Dim reject As New bAcClosing
-        Assert.True(reject.PassReject(supervisor, acno, EnumClass.TransactionPassRejectEnum.Reject, 3), reject.ErrorStr)
+        Assert.True(reject.PassReject(supervisor, rejected, EnumClass.TransactionPassRejectEnum.Reject, 3), reject.ErrorStr)
         Dim open As New bAccounts
-        Assert.True(open.GetRecord(acno))
+        Assert.True(open.GetRecord(rejected))
         Assert.Equal(before.Status, open.Status)
-        Assert.Equal(CInt(before.Status), CInt(New Db().Scalar("SELECT ISNULL(Status, 0) FROM AcClosing WHERE AcNo = " & acno)))
+        Assert.Equal(CInt(before.Status), CInt(New Db().Scalar("SELECT ISNULL(Status, 0) FROM AcClosing WHERE AcNo = " & rejected)))
     End Sub
 
     <Fact>
