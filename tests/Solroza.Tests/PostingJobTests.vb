@@ -200,7 +200,8 @@ Public Class PostingJobTests
         RejectAll(posted)
     End Sub
 
-    ' A day's balance of an account added on a fresh object, as the day end adds one, is read back.
+    ' A day's balance of an account added on a fresh object, as the day end adds one, is read back. The
+    ' row is taken out again, as the other jobs' reports read the days' balances.
     <Fact>
     Public Sub ADaysBalanceAddedOnAFreshObjectIsReadBack()
         Client.Run(AddressOf DayBalanceScenario)
@@ -208,11 +209,12 @@ Public Class PostingJobTests
 
     Private Shared Sub DayBalanceScenario()
         Const acno As Double = 1001010000907
-        Dim day As Date = WorkingDate.AddDays(CInt(Rows("select count(*) from balances where acno = " & acno).Rows(0)(0)))
-        Dim added As New bBalances With {.Acno = acno, .TrnDate = day, .BranchCode = 1001, .OpeningBalance = 250D, .ClosingBalance = 750D}
+        Dim added As New bBalances With {.Acno = acno, .TrnDate = WorkingDate, .BranchCode = 1001, .OpeningBalance = 250D, .ClosingBalance = 750D}
         Assert.True(added.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim back As New bBalances
-        Assert.True(back.GetRecord(acno, day))
+        Dim found As Boolean = back.GetRecord(acno, WorkingDate)
+        Call New Db().Execute("delete from balances where acno = " & acno)
+        Assert.True(found)
         Assert.Equal(750D, back.ClosingBalance)
     End Sub
 
