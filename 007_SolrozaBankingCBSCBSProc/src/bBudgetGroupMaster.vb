@@ -222,10 +222,9 @@ Public Class bBudgetGroupMaster
         Try
             objData = New dBudgetGroupMaster
             ' When no table is loaded yet, the record for the current BudgetGroupId is read
-            ' first. GetRecord replaces rsMain with the table it gets back.
+            ' first into rsMain. The properties keep the values the caller set.
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                GetRecord(BudgetGroupId)
+                rsMain = objData.GetRecord(BudgetGroupId, "")
             End If
             ' Add mode appends a blank row before FillRs, so there is a row 0 to fill even
             ' when no record was found.

@@ -36,6 +36,12 @@ Public Class ReturnsJobTests
         Dim groupBack As New bBudgetGroupMaster
         Assert.True(groupBack.GetRecord(groupId))
         Assert.Equal("OFFICE EXPENSES", groupBack.BudgetGroupName)
+        ' The group renamed from a fresh screen that sets its number and the new name keeps the new name.
+        Dim groupEdit As New bBudgetGroupMaster With {.BudgetGroupId = groupId, .BudgetGroupName = "OFFICE AND ADMIN EXPENSES",
+                                                      .BudgetMainGrpcode = 1, .Opr = 1, .EntryDate = #12/14/2026#}
+        Assert.True(groupEdit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Assert.True(groupBack.GetRecord(groupId))
+        Assert.Equal("OFFICE AND ADMIN EXPENSES", groupBack.BudgetGroupName)
 
         ' Two heads of the group, each budgeted for 2027 at branch 1001.
         Dim heads As New List(Of Integer)
