@@ -83,11 +83,14 @@ Public Class bCapitalBidderMst
                 ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert
             End If
 
+            ' An add loads the account's table for its columns only: the properties keep the values
+            ' the caller set, and the rows held are cleared so the added row is the one FillRs fills.
             If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
-                Call GetRecord(Acno)
+                rsMain = dsMisc.GetRecord(Acno, Nothing)
             End If
 
             If ActualUpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsR = rsMain.NewRow
                 rsMain.Rows.Add(rsR)
             Else

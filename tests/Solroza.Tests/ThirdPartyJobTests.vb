@@ -144,6 +144,24 @@ Public Class ThirdPartyJobTests
         Assert.Equal(legs, CInt(Rows(returnLegs).Rows(0)(0)))
     End Sub
 
+    ' A capital note bidder added for an account that already has a bidder row: the new row is stored
+    ' with its own status beside the first.
+    <Fact>
+    Public Sub ASecondBidderRowForAnAccountIsStoredWithItsStatus()
+        Client.Run(AddressOf BidderScenario)
+    End Sub
+
+    Private Shared Sub BidderScenario()
+        Const acno As Double = 1031001003199
+        Assert.True(New bCapitalBidderMst With {.Acno = acno, .Status = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim second As New bCapitalBidderMst With {.Acno = acno, .Status = 3}
+        Assert.True(second.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal(3, second.Status)
+        Dim stored As DataTable = Rows("select Status from CapitalBidderMst where Acno = " & acno & " order by Auto")
+        Call New Db().Execute("delete from CapitalBidderMst where Acno = " & acno)
+        Assert.Equal({1, 3}, stored.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Status"))).ToArray())
+    End Sub
+
     ' A broker's last commission date, and nothing else, edited and saved: the change is logged with
     ' its old and new dates.
     <Fact>
