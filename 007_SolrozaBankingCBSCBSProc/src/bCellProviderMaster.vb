@@ -116,7 +116,9 @@ Public Class bCellProviderMaster
                 Me.GetRecord(Code)
             End If
 
+            ' An add clears the rows held before, so the added row is the row 0 that FillRs fills.
             If UpdateMode = DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             Else

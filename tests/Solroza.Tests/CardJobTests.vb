@@ -91,6 +91,25 @@ Public Class CardJobTests
         Next
     End Sub
 
+    ' Two mobile providers added one after the other from the same screen object: each is stored with
+    ' its own name.
+    <Fact>
+    Public Sub ASecondProviderAddedFromTheSameScreenLeavesTheFirstAsItWas()
+        Client.Run(AddressOf ProviderScenario)
+    End Sub
+
+    Private Shared Sub ProviderScenario()
+        Dim screen As New bCellProviderMaster With {.Descr = "J28 FIRST NET", .Operator_Renamed = 1, .NodeId = 3}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim first As Short = screen.Code
+        screen.Descr = "J28 SECOND NET"
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim second As Short = screen.Code
+        Dim stored As DataTable = Rows("select Code, Descr from CellProviderMaster where Code in (" & first & ", " & second & ") order by Code")
+        Call New Db().Execute("delete from CellProviderMaster where Code in (" & first & ", " & second & ")")
+        Assert.Equal({"J28 FIRST NET", "J28 SECOND NET"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).ToArray())
+    End Sub
+
     <Fact>
     Public Sub AChannelLoginNeedsTheCustomersUserIdAndPassword()
         Client.Run(AddressOf LoginScenario)
