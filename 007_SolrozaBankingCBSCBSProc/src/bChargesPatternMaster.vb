@@ -112,9 +112,10 @@ Public Class bChargesPatternMaster
 
       ds = New dChargesPatternMaster
       If UpdateMode = DataUpdateEnum.Insert Then
-        ' Loading by Code gives the table its columns for NewRow. When no pattern has this code,
-        ' the added row is row 0 and FillRs fills it.
-        GetRecord(Code)
+        ' Loading by Code gives the table its columns for NewRow; the properties keep the values
+        ' the caller set, and the rows held are cleared, so the added row is row 0 and FillRs fills it.
+        rsMain = ds.GetRecord(Code)
+        rsMain.Rows.Clear()
         rsMain.Rows.Add(rsMain.NewRow())
       Else
         ' Must run before FillRs, because it compares stored row 0 with the new property values

@@ -21,6 +21,14 @@ CREATE TABLE ChargesMaster (
 )
 GO
 
+-- Charges patterns (bChargesPatternMaster; dChargesPatternMaster reads and updates them by Code).
+CREATE TABLE ChargesPatternMaster (
+  Code int NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+
 -- Service tax heads (bsTaxMaster; Code numbered by dSTaxMaster).
 CREATE TABLE STaxMaster (
   Code smallint NOT NULL,

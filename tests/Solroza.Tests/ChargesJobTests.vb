@@ -292,6 +292,24 @@ Public Class ChargesJobTests
         Assert.Equal(2, New bCommission().GetList(occ, "J23 TWO SLABS").Rows.Count)
     End Sub
 
+    ' A charges pattern entered under a code already in use is refused: the screen keeps the
+    ' description typed, and the stored pattern stays as it was, with no other row beside it.
+    <Fact>
+    Public Sub APatternEnteredUnderACodeInUseLeavesTheStoredOneAsItWas()
+        Client.Run(AddressOf PatternCodeScenario)
+    End Sub
+
+    Private Shared Sub PatternCodeScenario()
+        Dim code As Long = CLng(New Db().Scalar("select coalesce(max(Code), 0) + 1 from ChargesPatternMaster"))
+        Dim first As New bChargesPatternMaster With {.Code = code, .Description = "J23 MONTHLY", .CorrectedOpr = 1, .CorrectedNode = 3}
+        Assert.True(first.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim again As New bChargesPatternMaster With {.Code = code, .Description = "J23 QUARTERLY", .CorrectedOpr = 1, .CorrectedNode = 3}
+        Assert.ThrowsAny(Of Exception)(Function() again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal("J23 QUARTERLY", again.Description)
+        Dim stored As DataTable = Rows("select Code, Description from ChargesPatternMaster where Code = " & code)
+        Assert.Equal({"J23 MONTHLY"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Description"))).ToArray())
+    End Sub
+
     ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5. The add-on's
     ' rate then edited on a fresh object, its codes set and nothing loaded: its own row takes the new rate.
     <Fact>
