@@ -852,18 +852,17 @@ Public Class bConstituentBank
         Try
             Ob = New dConstituentBank
             ' When nothing has been loaded yet, the record for mvarBankCode is fetched so that
-            ' rsMain gets the data layer's table. If that row exists, FillProperties runs and
-            ' replaces every property the caller set before FillRs copies them back. So set
-            ' properties after loading, not before. mvarBankCode is narrowed to Short for this
-            ' call, and a code above 32,767 throws OverflowException.
+            ' rsMain gets the data layer's table. The properties keep the values the caller set.
+            ' mvarBankCode is narrowed to Short for this call, and a code above 32,767 throws
+            ' OverflowException.
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                GetRecord(mvarBankCode)
+                rsMain = Ob.GetRecord(mvarBankCode)
             End If
-            ' NewDataMode appends a blank row, but FillRs fills only Rows(0). The appended row
-            ' is the one filled only when the table was empty before this step. In OldDataMode
-            ' the table must already hold a row, or FillRs fails on Rows(0).
+            ' NewDataMode clears the rows held and appends a blank row, so the appended row is the
+            ' Rows(0) that FillRs fills. In OldDataMode the table must already hold a row, or
+            ' FillRs fails on Rows(0).
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 Dim R As DataRow
                 R = rsMain.NewRow
                 rsMain.Rows.Add(R)

@@ -107,6 +107,26 @@ Public Class RemittanceJobTests
         Assert.Equal(CInt(EnumClass.BCPOStatusEnum.IS_LD), CInt(marked.InstrumentStatus))
     End Sub
 
+    ' A constituent bank shown on the screen, then a new bank entered from it: the new bank is stored
+    ' under its own code and the shown one stays as it was.
+    <Fact>
+    Public Sub ABankEnteredAfterOneIsShownLeavesTheShownOneAsItWas()
+        Client.Run(AddressOf ConstituentBankScenario)
+    End Sub
+
+    Private Shared Sub ConstituentBankScenario()
+        Dim db As New Db
+        Assert.True(New bConstituentBank With {.Name = "J13 CITY BANK", .City = "PUNE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim city As Short = CShort(db.Scalar("select max(BankCode) from ConstituentBank"))
+        Dim screen As New bConstituentBank
+        Assert.True(screen.GetRecord(city))
+        screen.Name = "J13 TOWN BANK" : screen.City = "NASIK"
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim stored As DataTable = Rows("select Name, City from ConstituentBank where BankCode >= " & city & " order by BankCode")
+        db.Execute("delete from ConstituentBank where BankCode >= " & city)
+        Assert.Equal({"J13 CITY BANK|PUNE", "J13 TOWN BANK|NASIK"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name")) & "|" & CStr(r("City"))).ToArray())
+    End Sub
+
     <Fact>
     Public Sub DraftsAreCancelledAndRefundedToTheSbAccount()
         Client.Run(AddressOf CancelScenario)
