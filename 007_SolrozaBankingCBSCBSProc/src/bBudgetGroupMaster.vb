@@ -226,9 +226,10 @@ Public Class bBudgetGroupMaster
             If rsMain Is Nothing Then
                 rsMain = objData.GetRecord(BudgetGroupId, "")
             End If
-            ' Add mode appends a blank row before FillRs, so there is a row 0 to fill even
-            ' when no record was found.
+            ' Add mode clears the rows held and appends a blank row before FillRs, so the row 0
+            ' it fills is the new one.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsTemp = rsMain.NewRow
                 rsMain.Rows.Add(rsTemp)
             End If

@@ -42,6 +42,15 @@ Public Class ReturnsJobTests
         Assert.True(groupEdit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Assert.True(groupBack.GetRecord(groupId))
         Assert.Equal("OFFICE AND ADMIN EXPENSES", groupBack.BudgetGroupName)
+        ' A second group entered from that screen is added beside the first, which stays as it was.
+        Dim staffId As Integer = groupEdit.GetNextAutoNo()
+        groupEdit.BudgetGroupName = "STAFF EXPENSES"
+        Assert.True(groupEdit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(groupBack.GetRecord(groupId))
+        Assert.Equal("OFFICE AND ADMIN EXPENSES", groupBack.BudgetGroupName)
+        Assert.True(groupBack.GetRecord(staffId))
+        Assert.Equal("STAFF EXPENSES", groupBack.BudgetGroupName)
+        Call New bBudgetGroupMaster().DeleteBudgetGroup(staffId)
 
         ' Two heads of the group, each budgeted for 2027 at branch 1001.
         Dim heads As New List(Of Integer)
