@@ -109,11 +109,11 @@ Public Class bCellProviderMaster
 
             mObj = New dCellProviderMaster
 
-            ' With no row loaded yet, the record is fetched by the current Code. An update of a
-            ' Code with no stored row then fails in FillRs at Rows(0).
+            ' With no row loaded yet, the record is fetched by the current Code; the properties
+            ' keep the values the caller set. An update of a Code with no stored row then fails in
+            ' FillRs at Rows(0).
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                Me.GetRecord(Code)
+                rsMain = mObj.GetRecord(Code, "")
             End If
 
             ' An add clears the rows held before, so the added row is the row 0 that FillRs fills.

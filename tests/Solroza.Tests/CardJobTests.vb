@@ -92,7 +92,7 @@ Public Class CardJobTests
     End Sub
 
     ' Two mobile providers added one after the other from the same screen object: each is stored with
-    ' its own name.
+    ' its own name, and the first is renamed from a fresh screen.
     <Fact>
     Public Sub ASecondProviderAddedFromTheSameScreenLeavesTheFirstAsItWas()
         Client.Run(AddressOf ProviderScenario)
@@ -105,9 +105,11 @@ Public Class CardJobTests
         screen.Descr = "J28 SECOND NET"
         Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim second As Short = screen.Code
+        ' The first renamed from a fresh screen that sets its code and the new name keeps the new name.
+        Assert.True(New bCellProviderMaster With {.Code = first, .Descr = "J28 FIRST NET 4G", .Operator_Renamed = 1, .NodeId = 3}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
         Dim stored As DataTable = Rows("select Code, Descr from CellProviderMaster where Code in (" & first & ", " & second & ") order by Code")
         Call New Db().Execute("delete from CellProviderMaster where Code in (" & first & ", " & second & ")")
-        Assert.Equal({"J28 FIRST NET", "J28 SECOND NET"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).ToArray())
+        Assert.Equal({"J28 FIRST NET 4G", "J28 SECOND NET"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Descr"))).ToArray())
     End Sub
 
     <Fact>
