@@ -301,6 +301,7 @@ NoRec:
             Dim mvarSlab As Short
             Dim mFixedAdded As Decimal ' Fixed amount included in the charge
 
+            mAmt = pAmt
             mvarSlab = fFindSlabOnAmtNew(pAmt, pEndDt, pRsSlab)
             If mvarSlab <> -1 Then
                 ' A positive Flat is the final charge. Per-unit, percentage, Fixed, Minimum and

@@ -254,6 +254,32 @@ Public Class ChargesJobTests
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
     End Sub
 
+    ' A charge worked out on closing an SB account that holds 1000, over the quarter after its opening day:
+    ' 2 a started block of 100 of the balance, 20.
+    <Fact>
+    Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
+        Client.Run(AddressOf ClosingScenario)
+    End Sub
+
+    Private Shared Sub ClosingScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(FundHead, "J23 FUNDING", Br)
+        Dim blocks As Decimal()() = {New Decimal() {0D, 1000000D, 0D, 100D, 2D, 0D}}
+        SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
+        Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
+        TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
+
+        Dim quarter As Date = #3/14/2027#
+        For Each c As Decimal() In {New Decimal() {2331, 20}}
+            Dim calc As New bChargeCalc With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
+                .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
+            Dim found As String = ""
+            Assert.Equal(c(1), calc.fCalculateChargesForAcClose(sb, found))
+        Next
+    End Sub
+
     ' An instrument commission pattern of a base 10 plus a percentage: 1% on 1000 gives 20; above
     ' 1000 it is 1.8% rounded to tens, so 2000 gives 36 rounded to 40, 50 with the base.
     <Fact>
@@ -355,6 +381,41 @@ Public Class ChargesJobTests
             slabs.Rows.Add(row)
         Next
         Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+    End Sub
+
+    ' Charge no set for SB accounts of the branch's grade every fifth period
+    ' under pattern no, sub-pattern 001: its rule (the amount it is applied on, its base, its period) and its
+    ' slabs, each {from, to, flat, block, block charge, percentage}. Once.
+    Private Shared Sub SlabCharge(ByVal no As Short, ByVal applyAmtType As Short, ByVal baseType As Integer, ByVal period As Short,
+                                  ByVal slabs As Decimal()())
+        Dim chg As New bChargesMaster
+        If chg.GetRecord(no) Then Return
+        chg = New bChargesMaster With {.ChargesNo = no, .Description = "J23 CHARGE " & no, .GroupCode = EnumClass.ChgGroupEnum.Closing,
+            .IsApplicable = 1, .Operator1 = 1}
+        Assert.True(chg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim sp As New bChargesSubPattern With {.PatternNo = CStr(no), .SubPatternNo = "001", .Description = "J23 CHARGE " & no,
+            .ApplyAmtType = applyAmtType, .BaseType = CShort(baseType), .Period = period, .Operator1 = 1}
+        Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+        Dim slab As New bChargesSubPatternSlab
+        Dim rows As DataTable = slab.GetEmptySlab()
+        For Each band As Decimal() In slabs
+            Dim row As DataRow = rows.NewRow()
+            row("PatternNo") = CStr(no) : row("SubPatternNo") = "001" : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = band(0) : row("SlabTo") = band(1) : row("Flat") = band(2) : row("BlockNo") = band(3) : row("BlockCharge") = band(4)
+            row("Percentage") = band(5) : row("Fixed") = 0 : row("Free") = 0 : row("PerUnitCharge") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            rows.Rows.Add(row)
+        Next
+        Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, rows))
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim applied As New DataTable
+        For Each c As String In {"ChargesNo", "PatternNo", "Frequency", "PLAcNo", "CurrencyCode"}
+            applied.Columns.Add(c)
+        Next
+        applied.Rows.Add(no, CStr(no), 5, IncomeHead, "INR")
+        Dim setFor As New bBrGradeAcTypeCharges With {.BranchGrade = CStr(CShort(Val(branch.BranchGrade))), .AcType = 10}
+        setFor.LetAppliedChargesNo(applied)
+        Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and
