@@ -254,8 +254,9 @@ Public Class ChargesJobTests
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
     End Sub
 
-    ' A charge worked out on closing an SB account that holds 1000, over the quarter after its opening day:
-    ' 2 a started block of 100 of the balance, 20.
+    ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day:
+    ' 2 a started block of 100 of the balance, 20; 1% of the balance in the band above 500 (the band up to
+    ' 500 charging nothing), 10.
     <Fact>
     Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
         Client.Run(AddressOf ClosingScenario)
@@ -267,12 +268,14 @@ Public Class ChargesJobTests
         OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
         OpenHead(FundHead, "J23 FUNDING", Br)
         Dim blocks As Decimal()() = {New Decimal() {0D, 1000000D, 0D, 100D, 2D, 0D}}
+        Dim bands As Decimal()() = {New Decimal() {0D, 500D, 0D, 0D, 0D, 0D}, New Decimal() {501D, 1000000D, 0D, 0D, 0D, 1D}}
         SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
+        SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
         Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
         TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
 
         Dim quarter As Date = #3/14/2027#
-        For Each c As Decimal() In {New Decimal() {2331, 20}}
+        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}}
             Dim calc As New bChargeCalc With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
