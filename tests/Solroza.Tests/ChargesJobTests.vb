@@ -256,7 +256,7 @@ Public Class ChargesJobTests
 
     ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day:
     ' 2 a started block of 100 of the balance, 20; 1% of the balance in the band above 500 (the band up to
-    ' 500 charging nothing), 10.
+    ' 500 charging nothing), 10; a flat 25 by a rule that walks the quarter.
     <Fact>
     Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
         Client.Run(AddressOf ClosingScenario)
@@ -269,13 +269,15 @@ Public Class ChargesJobTests
         OpenHead(FundHead, "J23 FUNDING", Br)
         Dim blocks As Decimal()() = {New Decimal() {0D, 1000000D, 0D, 100D, 2D, 0D}}
         Dim bands As Decimal()() = {New Decimal() {0D, 500D, 0D, 0D, 0D, 0D}, New Decimal() {501D, 1000000D, 0D, 0D, 0D, 1D}}
+        Dim flat As Decimal()() = {New Decimal() {0D, 1000000D, 25D, 0D, 0D, 0D}}
         SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
         SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
+        SlabCharge(2333, 7, 0, 2, flat)
         Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
         TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
 
         Dim quarter As Date = #3/14/2027#
-        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}}
+        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}, New Decimal() {2333, 25}}
             Dim calc As New bChargeCalc With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
