@@ -335,6 +335,7 @@ Partial Public Class bChargeCalcARS
         Dim pFixedAdded As Decimal ' Fixed amount included in the charge
 
         Try
+            pMod = pAmt
             pSlabNo = fFindSlabOnAmtNew(pAmt, pEndDt, pRsSlab, True)
 
             If pSlabNo <> -1 Then

@@ -254,9 +254,9 @@ Public Class ChargesJobTests
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
     End Sub
 
-    ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day:
-    ' 2 a started block of 100 of the balance, 20; 1% of the balance in the band above 500 (the band up to
-    ' 500 charging nothing), 10; a flat 25 by a rule that walks the quarter.
+    ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day, by
+    ' the engine and by its ARS copy: 2 a started block of 100 of the balance, 20; 1% of the balance in the
+    ' band above 500 (the band up to 500 charging nothing), 10; a flat 25 by a rule that walks the quarter.
     <Fact>
     Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
         Client.Run(AddressOf ClosingScenario)
@@ -273,6 +273,7 @@ Public Class ChargesJobTests
         SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
         SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
         SlabCharge(2333, 7, 0, 2, flat)
+        SlabCharge(2335, 3, EnumClass.ChgCalBaseTypeEnum.CashReceiptEntryByVouchNo, 2, blocks)
         Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
         TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
 
@@ -282,6 +283,12 @@ Public Class ChargesJobTests
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
             Assert.Equal(c(1), calc.fCalculateChargesForAcClose(sb, found))
+        Next
+        For Each c As Decimal() In {New Decimal() {2335, 20}}
+            Dim ars As New bChargeCalcARS With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
+                .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
+            Dim found As String = ""
+            Assert.Equal(c(1), ars.fCalculateChargesForAcClose(sb, found))
         Next
     End Sub
 
