@@ -257,6 +257,8 @@ Public Class ChargesJobTests
     ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day, by
     ' the engine and by its ARS copy: 2 a started block of 100 of the balance, 20; 1% of the balance in the
     ' band above 500 (the band up to 500 charging nothing), 10; a flat 25 by a rule that walks the quarter.
+    ' The ARS copy's cash withdrawal charge on 3 withdrawals of 5000 takes 5 a withdrawal from the band 5000
+    ' falls in, 15, not the first band's 1%.
     <Fact>
     Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
         Client.Run(AddressOf ClosingScenario)
@@ -274,6 +276,8 @@ Public Class ChargesJobTests
         SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
         SlabCharge(2333, 7, 0, 2, flat)
         SlabCharge(2335, 3, EnumClass.ChgCalBaseTypeEnum.CashReceiptEntryByVouchNo, 2, blocks)
+        SlabCharge(2337, 1, EnumClass.ChgCalBaseTypeEnum.CashWithdrawals, 0,
+                   {New Decimal() {0D, 1000D, 0D, 0D, 0D, 1D}, New Decimal() {1001D, 1000000D, 0D, 1D, 5D, 0D}}, "0")
         Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
         TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
 
@@ -290,6 +294,8 @@ Public Class ChargesJobTests
             Dim found As String = ""
             Assert.Equal(c(1), ars.fCalculateChargesForAcClose(sb, found))
         Next
+        Dim pl As Double
+        Assert.Equal(15D, New bChargeCalcARS().TrnChgForAmtnBT(sb, Br, "001", 2337, 5000D, 3, WorkingDate, pl))
     End Sub
 
     ' An instrument commission pattern of a base 10 plus a percentage: 1% on 1000 gives 20; above
@@ -395,15 +401,15 @@ Public Class ChargesJobTests
         Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
     End Sub
 
-    ' Charge no set for SB accounts of the branch's grade every fifth period
+    ' Charge no (not periodical when given "0") set for SB accounts of the branch's grade every fifth period
     ' under pattern no, sub-pattern 001: its rule (the amount it is applied on, its base, its period) and its
     ' slabs, each {from, to, flat, block, block charge, percentage}. Once.
     Private Shared Sub SlabCharge(ByVal no As Short, ByVal applyAmtType As Short, ByVal baseType As Integer, ByVal period As Short,
-                                  ByVal slabs As Decimal()())
+                                  ByVal slabs As Decimal()(), Optional ByVal isPeriodical As String = "")
         Dim chg As New bChargesMaster
         If chg.GetRecord(no) Then Return
         chg = New bChargesMaster With {.ChargesNo = no, .Description = "J23 CHARGE " & no, .GroupCode = EnumClass.ChgGroupEnum.Closing,
-            .IsApplicable = 1, .Operator1 = 1}
+            .IsPeriodical = isPeriodical, .IsApplicable = 1, .Operator1 = 1}
         Assert.True(chg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim sp As New bChargesSubPattern With {.PatternNo = CStr(no), .SubPatternNo = "001", .Description = "J23 CHARGE " & no,
             .ApplyAmtType = applyAmtType, .BaseType = CShort(baseType), .Period = period, .Operator1 = 1}
