@@ -15,7 +15,8 @@ Partial Public Class bChargeCalcARS
 
     ''' <summary>
     ''' Returns the charge for one withdrawal amount, or 0 when no slab matches or the yearly
-    ''' free entries are not yet used up. Only the first slab row is read.
+    ''' free entries are not yet used up. The charge is worked out from the matched slab; the report
+    ''' row shows the first slab row.
     ''' </summary>
     Private Function FChGForAllWithdrawEntry(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, _
                                              ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, _
@@ -36,14 +37,14 @@ Partial Public Class bChargeCalcARS
                 ' The free-entry check is skipped when the yearly entry count is 0. If the
                 ' count does not exceed Free, no charge is worked out.
                 If pYearlyFolioEnt <> 0 Then
-                    If pYearlyFolioEnt > Val(pRsSlab.Rows(0)("Free") & "") Then
-                        If pYearlyFolioEnt - mAmt < Val(pRsSlab.Rows(0)("Free") & "") Then
-                            mAmt = pYearlyFolioEnt - Val(pRsSlab.Rows(0)("Free") & "")
+                    If pYearlyFolioEnt > Val(pRsSlab.Rows(mSlab - 1)("Free") & "") Then
+                        If pYearlyFolioEnt - mAmt < Val(pRsSlab.Rows(mSlab - 1)("Free") & "") Then
+                            mAmt = pYearlyFolioEnt - Val(pRsSlab.Rows(mSlab - 1)("Free") & "")
                         End If
                         ' Free is added back here because it is subtracted again below. For
                         ' example, with Free 10 and mAmt 2, this gives 12, and 12 - 10 leaves
                         ' 2 chargeable.
-                        mAmt = mAmt + Val(pRsSlab.Rows(0)("Free") & "")
+                        mAmt = mAmt + Val(pRsSlab.Rows(mSlab - 1)("Free") & "")
                     Else
                         mSlab = -1
                     End If
@@ -53,43 +54,43 @@ Partial Public Class bChargeCalcARS
             If mSlab <> -1 Then
                 ' A positive flat charge takes precedence: Fixed, Minimum and Maximum are not
                 ' applied to it.
-                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) AndAlso pRsSlab.Rows(0)("Flat") > 0 Then
-                    FChGForAllWithdrawEntry = pRsSlab.Rows(0)("Flat")
+                If Not IsDBNull(pRsSlab.Rows(mSlab - 1)("Flat")) AndAlso pRsSlab.Rows(mSlab - 1)("Flat") > 0 Then
+                    FChGForAllWithdrawEntry = pRsSlab.Rows(mSlab - 1)("Flat")
                 Else
-                    If pRsSlab.Rows(0)("BlockNo") > 0 Then
+                    If pRsSlab.Rows(mSlab - 1)("BlockNo") > 0 Then
                         ' This gives the number of blocks. For example, 5000 / 1000 = 5
                         ' blocks, less Free.
-                        mCalcAmt = mAmt / pRsSlab.Rows(0)("BlockNo")
+                        mCalcAmt = mAmt / pRsSlab.Rows(mSlab - 1)("BlockNo")
 
-                        mCalcAmt = mCalcAmt - IIf(IsDBNull(pRsSlab.Rows(0)("Free")), 0, pRsSlab.Rows(0)("Free"))
+                        mCalcAmt = mCalcAmt - IIf(IsDBNull(pRsSlab.Rows(mSlab - 1)("Free")), 0, pRsSlab.Rows(mSlab - 1)("Free"))
                     Else
                         mCalcAmt = mAmt
-                        mCalcAmt = mCalcAmt - IIf(IsDBNull(pRsSlab.Rows(0)("Free")), 0, pRsSlab.Rows(0)("Free"))
+                        mCalcAmt = mCalcAmt - IIf(IsDBNull(pRsSlab.Rows(mSlab - 1)("Free")), 0, pRsSlab.Rows(mSlab - 1)("Free"))
                     End If
                     ' The per-unit charge uses the full amount with no Free deducted. It
                     ' stands only if neither a percentage nor a block rule overwrites it
                     ' below.
-                    If pRsSlab.Rows(0)("PerUnitCharge") > 0 Then
-                        FChGForAllWithdrawEntry = mAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
+                    If pRsSlab.Rows(mSlab - 1)("PerUnitCharge") > 0 Then
+                        FChGForAllWithdrawEntry = mAmt * IIf(IsDBNull(pRsSlab.Rows(mSlab - 1)("PerUnitCharge")), 0, pRsSlab.Rows(mSlab - 1)("PerUnitCharge"))
                     End If
                     ' When nothing is chargeable, Fixed, Minimum and Maximum are all skipped.
                     If mCalcAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) OrElse pRsSlab.Rows(0)("Percentage") <= 0 Then
-                            If pRsSlab.Rows(0)("BlockNo") > 0 Then
-                                FChGForAllWithdrawEntry = mCalcAmt * IIf(IsDBNull(pRsSlab.Rows(0)("BlockCharge")), 0, pRsSlab.Rows(0)("BlockCharge"))
+                        If IsDBNull(pRsSlab.Rows(mSlab - 1)("Percentage")) OrElse pRsSlab.Rows(mSlab - 1)("Percentage") <= 0 Then
+                            If pRsSlab.Rows(mSlab - 1)("BlockNo") > 0 Then
+                                FChGForAllWithdrawEntry = mCalcAmt * IIf(IsDBNull(pRsSlab.Rows(mSlab - 1)("BlockCharge")), 0, pRsSlab.Rows(mSlab - 1)("BlockCharge"))
                             End If
                         Else
-                            FChGForAllWithdrawEntry = (mCalcAmt * pRsSlab.Rows(0)("Percentage")) / 100
+                            FChGForAllWithdrawEntry = (mCalcAmt * pRsSlab.Rows(mSlab - 1)("Percentage")) / 100
                         End If
                         ' Fixed is added before the limits are checked, so the limits bound
                         ' the total charge.
-                        FChGForAllWithdrawEntry = FChGForAllWithdrawEntry + pRsSlab.Rows(0)("Fixed")
-                        mFixedAdded = pRsSlab.Rows(0)("Fixed")
+                        FChGForAllWithdrawEntry = FChGForAllWithdrawEntry + pRsSlab.Rows(mSlab - 1)("Fixed")
+                        mFixedAdded = pRsSlab.Rows(mSlab - 1)("Fixed")
                         'Validate Minimum And Maximum Charges
-                        If FChGForAllWithdrawEntry < pRsSlab.Rows(0)("Minimum") Then
-                            If pRsSlab.Rows(0)("Minimum") > 0 Then FChGForAllWithdrawEntry = pRsSlab.Rows(0)("Minimum")
-                        ElseIf FChGForAllWithdrawEntry > pRsSlab.Rows(0)("Maximum") Then
-                            If pRsSlab.Rows(0)("Maximum") > 0 Then FChGForAllWithdrawEntry = pRsSlab.Rows(0)("Maximum")
+                        If FChGForAllWithdrawEntry < pRsSlab.Rows(mSlab - 1)("Minimum") Then
+                            If pRsSlab.Rows(mSlab - 1)("Minimum") > 0 Then FChGForAllWithdrawEntry = pRsSlab.Rows(mSlab - 1)("Minimum")
+                        ElseIf FChGForAllWithdrawEntry > pRsSlab.Rows(mSlab - 1)("Maximum") Then
+                            If pRsSlab.Rows(mSlab - 1)("Maximum") > 0 Then FChGForAllWithdrawEntry = pRsSlab.Rows(mSlab - 1)("Maximum")
                         End If
                     End If
                 End If

@@ -276,6 +276,7 @@ Public Class ChargesJobTests
         SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
         SlabCharge(2333, 7, 0, 2, flat)
         SlabCharge(2335, 3, EnumClass.ChgCalBaseTypeEnum.CashReceiptEntryByVouchNo, 2, blocks)
+        SlabCharge(2336, 3, EnumClass.ChgCalBaseTypeEnum.WithdrawalAmount, 2, bands)
         SlabCharge(2337, 1, EnumClass.ChgCalBaseTypeEnum.CashWithdrawals, 0,
                    {New Decimal() {0D, 1000D, 0D, 0D, 0D, 1D}, New Decimal() {1001D, 1000000D, 0D, 1D, 5D, 0D}}, "0")
         Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
@@ -288,7 +289,7 @@ Public Class ChargesJobTests
             Dim found As String = ""
             Assert.Equal(c(1), calc.fCalculateChargesForAcClose(sb, found))
         Next
-        For Each c As Decimal() In {New Decimal() {2335, 20}}
+        For Each c As Decimal() In {New Decimal() {2335, 20}, New Decimal() {2336, 10}}
             Dim ars As New bChargeCalcARS With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
