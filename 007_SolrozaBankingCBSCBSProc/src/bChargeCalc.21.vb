@@ -13,8 +13,9 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
 
     ''' <summary>
     ''' Charges an account on the number of cheques deposited for outward clearing. pAmt is
-    ''' never part of the calculation and only goes to PrintList. Every slab value is read from
-    ''' the first row of pRsSlab. The result is 0 when no slab applies.
+    ''' never part of the calculation and only goes to PrintList. The charge is worked out from
+    ''' the matched slab; the report row shows the first row of pRsSlab. The result is 0 when no
+    ''' slab applies.
     ''' </summary>
     Private Function FChGForChequeDeposit(ByVal pAcNo As Double, ByVal pAmt As Decimal, ByVal pRsSlab As DataTable, ByVal pStartDt As Object, ByVal pEndDt As Object, ByVal pBaseType As Short, Optional ByVal pChgBaseType As Object = Nothing, Optional ByVal pBrGrade As Int32 = 0, Optional ByVal pApplAmtType As Int32 = 0, Optional ByVal pPLAcNo As Double = 0) As Decimal
 
@@ -47,31 +48,31 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
             ' periodical log row is written.
             If Not mApplicableSlab = -1 Then
                 'Apply flat charge if any
-                If Not IsDBNull(pRsSlab.Rows(0).Item("Flat")) AndAlso pRsSlab.Rows(0).Item("Flat") > 0 Then
-                    mCalcGName = pRsSlab.Rows(0).Item("Flat")
+                If Not IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("Flat")) AndAlso pRsSlab.Rows(mApplicableSlab - 1).Item("Flat") > 0 Then
+                    mCalcGName = pRsSlab.Rows(mApplicableSlab - 1).Item("Flat")
                 Else
-                    If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
+                    If pRsSlab.Rows(mApplicableSlab - 1).Item("BlockNo") > 0 Then
                         'monthly_octroi will be in setup for block no charge
                         'if charge is in fixed and we want to apply domicliary charge then we need to pass amount as baseamt...
                         'so basically we are going to put monthly_octroi for fixed type of charge , effectively which is one time only
                         'that also will come against first withdrawal of each new quarter
-                        mBlockNo = mTotalUnit / pRsSlab.Rows(0).Item("BlockNo")
+                        mBlockNo = mTotalUnit / pRsSlab.Rows(mApplicableSlab - 1).Item("BlockNo")
 
                         'Now reducing the free units from Charge Base (No. of Units)
-                        mBlockNo = mBlockNo - IIf(IsDBNull(pRsSlab.Rows(0).Item("Free")), 0, pRsSlab.Rows(0).Item("Free"))
+                        mBlockNo = mBlockNo - IIf(IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("Free")), 0, pRsSlab.Rows(mApplicableSlab - 1).Item("Free"))
 
                     Else
                         mBlockNo = mTotalUnit
                         'Now reducing the free units from Charge Base (No. of Units)
-                        mBlockNo = mBlockNo - IIf(IsDBNull(pRsSlab.Rows(0).Item("Free")), 0, pRsSlab.Rows(0).Item("Free"))
+                        mBlockNo = mBlockNo - IIf(IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("Free")), 0, pRsSlab.Rows(mApplicableSlab - 1).Item("Free"))
                     End If
 
                     'per unit calculation
-                    If pRsSlab.Rows(0).Item("PerUnitCharge") > 0 Then
+                    If pRsSlab.Rows(mApplicableSlab - 1).Item("PerUnitCharge") > 0 Then
                         ' The per-unit amount is taken on the full unit count, so Free is not
                         ' deducted for per-unit charging. If BlockNo or Percentage is set, the
                         ' per-unit amount is overwritten below.
-                        mCalcGName = (mTotalUnit * (IIf(IsDBNull(pRsSlab.Rows(0).Item("PerUnitCharge")), 0, pRsSlab.Rows(0).Item("PerUnitCharge"))))
+                        mCalcGName = (mTotalUnit * (IIf(IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("PerUnitCharge")), 0, pRsSlab.Rows(mApplicableSlab - 1).Item("PerUnitCharge"))))
                     End If
 
                     ' When free units use up the whole base, no charge is computed and neither
@@ -80,28 +81,28 @@ Partial Public Class bChargeCalc : Inherits BusinessCommon
                         'Calculate the charges on Block Charge on No Of Balnace in Cash Deposit Account
                         'and Percentage is not applicable
                         'i.e Charge Amt is calculated on block value
-                        If IsDBNull(pRsSlab.Rows(0).Item("Percentage")) OrElse pRsSlab.Rows(0).Item("Percentage") <= 0 Then
-                            If pRsSlab.Rows(0).Item("BlockNo") > 0 Then
-                                mCalcGName = mBlockNo * (IIf(IsDBNull(pRsSlab.Rows(0).Item("BlockCharge")), 0, pRsSlab.Rows(0).Item("BlockCharge")))
+                        If IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("Percentage")) OrElse pRsSlab.Rows(mApplicableSlab - 1).Item("Percentage") <= 0 Then
+                            If pRsSlab.Rows(mApplicableSlab - 1).Item("BlockNo") > 0 Then
+                                mCalcGName = mBlockNo * (IIf(IsDBNull(pRsSlab.Rows(mApplicableSlab - 1).Item("BlockCharge")), 0, pRsSlab.Rows(mApplicableSlab - 1).Item("BlockCharge")))
                             End If
                         Else
                             'AMT*RATE/100 i.e Charge is calculated on Percenatge
-                            mCalcGName = (mBlockNo * pRsSlab.Rows(0).Item("Percentage")) / 100
+                            mCalcGName = (mBlockNo * pRsSlab.Rows(mApplicableSlab - 1).Item("Percentage")) / 100
                         End If
 
                         'Revised Service Charge (as Discussed in meeting on 20-mar-2012)
-                        mCalcGName = mCalcGName + pRsSlab.Rows(0).Item("Fixed")
-                        mFixedAdded = pRsSlab.Rows(0).Item("Fixed")
+                        mCalcGName = mCalcGName + pRsSlab.Rows(mApplicableSlab - 1).Item("Fixed")
+                        mFixedAdded = pRsSlab.Rows(mApplicableSlab - 1).Item("Fixed")
 
                         'If charge applied then Apply minimum value on final charge amount
                         'Apply Maximum value on final charge amount
-                        If mCalcGName < pRsSlab.Rows(0).Item("Minimum") Then
-                            If pRsSlab.Rows(0).Item("Minimum") > 0 Then
-                                mCalcGName = pRsSlab.Rows(0).Item("Minimum")
+                        If mCalcGName < pRsSlab.Rows(mApplicableSlab - 1).Item("Minimum") Then
+                            If pRsSlab.Rows(mApplicableSlab - 1).Item("Minimum") > 0 Then
+                                mCalcGName = pRsSlab.Rows(mApplicableSlab - 1).Item("Minimum")
                             End If
                         Else
-                            If mCalcGName > pRsSlab.Rows(0).Item("Maximum") Then
-                                If pRsSlab.Rows(0).Item("Maximum") > 0 Then mCalcGName = pRsSlab.Rows(0).Item("Maximum")
+                            If mCalcGName > pRsSlab.Rows(mApplicableSlab - 1).Item("Maximum") Then
+                                If pRsSlab.Rows(mApplicableSlab - 1).Item("Maximum") > 0 Then mCalcGName = pRsSlab.Rows(mApplicableSlab - 1).Item("Maximum")
                             End If
                         End If
                     End If

@@ -37,46 +37,46 @@ Partial Public Class bChargeCalcARS
             intRow = fFindSlabOnAmt(ChgBaseAmt, pEndDt, pRsSlab, True)
 
             If intRow <> -1 Then    'WHEN SLAB RECORD IS FOUND
-                If Not IsDBNull(pRsSlab.Rows(0)("Flat")) AndAlso pRsSlab.Rows(0)("Flat") > 0 Then    'FLAT
-                    pCharge = pRsSlab.Rows(0)("Flat")
+                If Not IsDBNull(pRsSlab.Rows(intRow - 1)("Flat")) AndAlso pRsSlab.Rows(intRow - 1)("Flat") > 0 Then    'FLAT
+                    pCharge = pRsSlab.Rows(intRow - 1)("Flat")
                 Else
-                    If pRsSlab.Rows(0)("BlockNo") > 0 Then 'BLOCKWISE
+                    If pRsSlab.Rows(intRow - 1)("BlockNo") > 0 Then 'BLOCKWISE
                         ' Example: 25 cheques, BlockNo 10 and Free 1 give a base of 1.5.
                         ' BlockCharge 20 gives 30, plus Fixed 5 is 35, raised to 50 if Minimum is
                         ' 50.
-                        mBaseAmt = ChgBaseAmt / pRsSlab.Rows(0)("BlockNo")
-                        mBaseAmt = mBaseAmt - IIf(IsDBNull(pRsSlab.Rows(0)("Free")), 0, pRsSlab.Rows(0)("Free"))
+                        mBaseAmt = ChgBaseAmt / pRsSlab.Rows(intRow - 1)("BlockNo")
+                        mBaseAmt = mBaseAmt - IIf(IsDBNull(pRsSlab.Rows(intRow - 1)("Free")), 0, pRsSlab.Rows(intRow - 1)("Free"))
                     Else
                         mBaseAmt = ChgBaseAmt
-                        mBaseAmt = mBaseAmt - IIf(IsDBNull(pRsSlab.Rows(0)("Free")), 0, pRsSlab.Rows(0)("Free"))
+                        mBaseAmt = mBaseAmt - IIf(IsDBNull(pRsSlab.Rows(intRow - 1)("Free")), 0, pRsSlab.Rows(intRow - 1)("Free"))
                     End If
-                    If pRsSlab.Rows(0)("PerUnitCharge") > 0 Then
+                    If pRsSlab.Rows(intRow - 1)("PerUnitCharge") > 0 Then
                         ' Per-unit pricing uses the full count, so Free is not deducted from it.
                         ' A later percentage or block charge overwrites this amount.
-                        pCharge = ChgBaseAmt * IIf(IsDBNull(pRsSlab.Rows(0)("PerUnitCharge")), 0, pRsSlab.Rows(0)("PerUnitCharge"))
+                        pCharge = ChgBaseAmt * IIf(IsDBNull(pRsSlab.Rows(intRow - 1)("PerUnitCharge")), 0, pRsSlab.Rows(intRow - 1)("PerUnitCharge"))
                     End If
                     ' The percentage, block, Fixed and min/max steps run only on a positive base.
                     ' When Free uses up the whole base, the charge stays 0 or the per-unit amount,
                     ' and no Minimum is applied.
                     If mBaseAmt > 0 Then
-                        If IsDBNull(pRsSlab.Rows(0)("Percentage")) OrElse pRsSlab.Rows(0)("Percentage") <= 0 Then
-                            If pRsSlab.Rows(0)("BlockNo") > 0 Then
-                                pCharge = ((mBaseAmt) * IIf(IsDBNull(pRsSlab.Rows(0)("BlockCharge")), 0, pRsSlab.Rows(0)("BlockCharge")))
+                        If IsDBNull(pRsSlab.Rows(intRow - 1)("Percentage")) OrElse pRsSlab.Rows(intRow - 1)("Percentage") <= 0 Then
+                            If pRsSlab.Rows(intRow - 1)("BlockNo") > 0 Then
+                                pCharge = ((mBaseAmt) * IIf(IsDBNull(pRsSlab.Rows(intRow - 1)("BlockCharge")), 0, pRsSlab.Rows(intRow - 1)("BlockCharge")))
                             End If
                         Else
-                            pCharge = (mBaseAmt * pRsSlab.Rows(0)("Percentage")) / 100
+                            pCharge = (mBaseAmt * pRsSlab.Rows(intRow - 1)("Percentage")) / 100
                         End If
-                        pCharge = pCharge + pRsSlab.Rows(0)("Fixed")
-                        mFixedAdded = pRsSlab.Rows(0)("Fixed")
+                        pCharge = pCharge + pRsSlab.Rows(intRow - 1)("Fixed")
+                        mFixedAdded = pRsSlab.Rows(intRow - 1)("Fixed")
                         ' Minimum and Maximum apply only when above zero, and they apply to the
                         ' total including Fixed.
-                        If pCharge < pRsSlab.Rows(0)("Minimum") Then
-                            If pRsSlab.Rows(0)("Minimum") > 0 Then
-                                pCharge = pRsSlab.Rows(0)("Minimum")
+                        If pCharge < pRsSlab.Rows(intRow - 1)("Minimum") Then
+                            If pRsSlab.Rows(intRow - 1)("Minimum") > 0 Then
+                                pCharge = pRsSlab.Rows(intRow - 1)("Minimum")
                             End If
-                        ElseIf pCharge > pRsSlab.Rows(0)("Maximum") Then
-                            If pRsSlab.Rows(0)("Maximum") > 0 Then
-                                pCharge = pRsSlab.Rows(0)("Maximum")
+                        ElseIf pCharge > pRsSlab.Rows(intRow - 1)("Maximum") Then
+                            If pRsSlab.Rows(intRow - 1)("Maximum") > 0 Then
+                                pCharge = pRsSlab.Rows(intRow - 1)("Maximum")
                             End If
                         End If
                     End If
