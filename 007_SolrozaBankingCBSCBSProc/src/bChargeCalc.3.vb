@@ -491,6 +491,8 @@ Partial Public Class bChargeCalc
                         ElseIf rsPatType.Rows(0)("ApplyAmtType") = 5 Then
                         ElseIf rsPatType.Rows(0)("ApplyAmtType") = 7 Then
                             mChgForAcNo = FChGForFlat(pAcNo, rsPatSubPat, dteFrom, varToDate)
+                            mvarAcCloseTotalChg += mChgForAcNo
+                            mvarChgForAcNo = mChgForAcNo
                             Exit Function
                         ElseIf rsPatType.Rows(0)("ApplyAmtType") = 8 Then
                             mBalanceForChgCal = FindCashDeposits(pAcNo, dteFrom, varToDate, False, False, "")

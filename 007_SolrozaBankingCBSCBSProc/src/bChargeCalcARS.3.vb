@@ -313,9 +313,11 @@ fExitHere:
                                 ElseIf rsSubPat.Rows(0).Item("ApplyAmtType") = EnumClass.ChgCalcBasisEnum.FlatType Then
 
                                     ' The flat charge is worked out once, over the first window
-                                    ' only. Leaving the loop here also skips the running total and
-                                    ' the progress message below.
+                                    ' only, and added to the running total here. Leaving the loop
+                                    ' skips the progress message below.
                                     pClosureCharge = FChGForFlat(pAcNo, rsSubSlabs, vnStartDateMinBal, vnEndDateMinBal)
+                                    mvarAcCloseTotalChg = mvarAcCloseTotalChg + pClosureCharge
+                                    mvarChgForAcNo = pClosureCharge
                                     Exit While
                                 ElseIf rsSubPat.Rows(0).Item("ApplyAmtType") = EnumClass.ChgCalcBasisEnum.AppTrnTypeCashRcpt Then
 
@@ -544,9 +546,11 @@ fExitHere:
                             ElseIf rsSubPat.Rows(0).Item("ApplyAmtType") = EnumClass.ChgCalcBasisEnum.LastFinYearIntPaid Then
 
                             ElseIf rsSubPat.Rows(0).Item("ApplyAmtType") = EnumClass.ChgCalcBasisEnum.FlatType Then
-                                ' The flat charge is worked out over the whole span. Jumping to
-                                ' fExitPoint skips the running total and the progress message.
+                                ' The flat charge is worked out over the whole span and added to
+                                ' the total here. Jumping to fExitPoint skips the progress message.
                                 pClosureCharge = FChGForFlat(pAcNo, rsSubSlabs, vnStartDateMinBal, vnEndDateMinBal)
+                                mvarAcCloseTotalChg = mvarAcCloseTotalChg + pClosureCharge
+                                mvarChgForAcNo = pClosureCharge
                                 GoTo fExitPoint
                             ElseIf rsSubPat.Rows(0).Item("ApplyAmtType") = EnumClass.ChgCalcBasisEnum.AppTrnTypeCashRcpt Then
 

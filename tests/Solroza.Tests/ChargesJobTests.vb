@@ -256,9 +256,9 @@ Public Class ChargesJobTests
 
     ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day, by
     ' the engine and by its ARS copy: 2 a started block of 100 of the balance, 20; 1% of the balance in the
-    ' band above 500 (the band up to 500 charging nothing), 10; a flat 25 by a rule that walks the quarter.
-    ' The ARS copy's cash withdrawal charge on 3 withdrawals of 5000 takes 5 a withdrawal from the band 5000
-    ' falls in, 15, not the first band's 1%.
+    ' band above 500 (the band up to 500 charging nothing), 10; a flat 25, whether the rule walks the quarter
+    ' or takes the span at once. The ARS copy's cash withdrawal charge on 3 withdrawals of 5000 takes 5 a
+    ' withdrawal from the band 5000 falls in, 15, not the first band's 1%.
     <Fact>
     Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
         Client.Run(AddressOf ClosingScenario)
@@ -275,6 +275,7 @@ Public Class ChargesJobTests
         SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
         SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
         SlabCharge(2333, 7, 0, 2, flat)
+        SlabCharge(2334, 7, 0, 1, flat)
         SlabCharge(2335, 3, EnumClass.ChgCalBaseTypeEnum.CashReceiptEntryByVouchNo, 2, blocks)
         SlabCharge(2336, 3, EnumClass.ChgCalBaseTypeEnum.WithdrawalAmount, 2, bands)
         SlabCharge(2337, 1, EnumClass.ChgCalBaseTypeEnum.CashWithdrawals, 0,
@@ -283,13 +284,13 @@ Public Class ChargesJobTests
         TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
 
         Dim quarter As Date = #3/14/2027#
-        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}, New Decimal() {2333, 25}}
+        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}, New Decimal() {2333, 25}, New Decimal() {2334, 25}}
             Dim calc As New bChargeCalc With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
             Assert.Equal(c(1), calc.fCalculateChargesForAcClose(sb, found))
         Next
-        For Each c As Decimal() In {New Decimal() {2335, 20}, New Decimal() {2336, 10}}
+        For Each c As Decimal() In {New Decimal() {2335, 20}, New Decimal() {2336, 10}, New Decimal() {2333, 25}, New Decimal() {2334, 25}}
             Dim ars As New bChargeCalcARS With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
                 .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
             Dim found As String = ""
