@@ -331,7 +331,7 @@ Partial Public Class bChargeCalcARS
 
                     If temp > 0 Then
 
-                        If IsDBNull(rsSlb("Percentage")) OrElse pRsSlab.Rows(0)("Percentage") <= 0 Then
+                        If IsDBNull(rsSlb("Percentage")) OrElse rsSlb("Percentage") <= 0 Then
                             If rsSlb("BlockNo") > 0 Then
                                 pChg = temp * IIf(IsDBNull(rsSlb("BlockCharge")), 0, rsSlb("BlockCharge"))
                             End If
