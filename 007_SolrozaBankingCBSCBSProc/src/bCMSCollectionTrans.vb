@@ -1151,7 +1151,9 @@ Public Class bCMSCollectionTrans
 
         Try
 
-            If IsNothing(dt) OrElse dt.Rows.Count > 0 Then Return True
+            objTxn = New bDailyTransactions
+
+            If IsNothing(dt) OrElse dt.Rows.Count = 0 Then Return True
 
             For Each R In dt.Rows
 

@@ -229,13 +229,13 @@ Public Class ReturnsJobTests
         Assert.Equal(1, agentBack.Authorised)
         Assert.Equal(custNo, agentBack.CustomerNumber)
 
-        ' Two days' collections: cash, then cash and clearing; both wait for authorisation.
+        ' Two days' collections: cash, then cash, clearing and a transfer; both wait for authorisation.
         Dim batches As New List(Of Integer)
         For Each day As Date In {#12/14/2026#, #12/15/2026#}
             Dim coll As New bCMSDailyCollection With {.BranchCode = 1001, .CurrencyCode = "inr", .CollAgentCode = agentNo,
                 .PickupPointCode = pointNo, .CollDate = day, .CashVouchers = 4, .CashAmount = 10000D,
                 .EntryOpr = 1, .EntryNode = 3, .EntryDate = #12/14/2026#}
-            If day = #12/15/2026# Then coll.ClgVouchers = 2 : coll.ClgAmount = 7500D
+            If day = #12/15/2026# Then coll.ClgVouchers = 2 : coll.ClgAmount = 7500D : coll.TrfVouchers = 1 : coll.TrfAmount = 1500D
             Assert.True(coll.IsValid(), coll.ErrorStr)
             Assert.True(coll.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
             batches.Add(coll.BatchID)
@@ -284,6 +284,20 @@ Public Class ReturnsJobTests
         Assert.All(vouchers.Rows.Cast(Of DataRow), Sub(r) Assert.Equal(1, CInt(r("crdr"))))
         Assert.Equal(10000D, Balance(corporate))
         Assert.Equal(head0 + 10000D, Balance(head, True))
+
+        ' The second day's transfer of 1500 from the corporate account to the agent's, entered, saved and
+        ' passed: the corporate account is debited and the entry linked to its voucher.
+        Dim payee As Double = OpenAccountAt(1001, "SWIFT COURIERS AGENT", otherBranch:=True)
+        Dim trf As New bCMSCollectionTrans With {.TrnDate = #12/14/2026#, .BranchCode = 1001, .BatchId = batches(1), .CollAgentCode = agentNo,
+            .TrnType = EnumClass.BookingTrnTypeEnum.TransactionByTransfer, .CrDR = EnumClass.TransactionNatureEnum.Credit, .AcNo = CLng(corporate),
+            .TrfAcNo = CLng(payee), .Amount = 1500D, .Particulars = "CMS TRANSFER", .OPR = 1, .EntryNode = 3, .EntryTime = Now}
+        Assert.True(trf.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(cms.SaveBatch(batches(1), EnumClass.BookingTrnTypeEnum.TransactionByTransfer), cms.ErrorStr)
+        Assert.True(cms.PassRejectBatch(1, batches(1), EnumClass.BookingTrnTypeEnum.TransactionByTransfer, 2, 4, Now), cms.ErrorStr)
+        Dim debit As DataTable = Rows("select d.amount from cmscollectiontrans c, dailytransactions d where c.batchid = " & batches(1) &
+            " and c.trntype = 3 and d.auto = c.dailyauto and d.branchcode = 1001 and d.trndate = c.trndate and d.acno = " & corporate)
+        Assert.Equal(1500D, CDec(Assert.Single(debit.Rows.Cast(Of DataRow))("amount")))
+        Assert.Equal(8500D, Balance(corporate))
     End Sub
 
     <Fact>
