@@ -1204,7 +1204,7 @@ Public Class bCMSCollectionTrans
                         .AcNo = R("TrfAcno")
                         .Amount = R("Amount")
                         .BranchCode = R("BranchCode")
-                        .CrDr = TransactionNatureEnum.TransferCredit
+                        .CrDr = TransactionNatureEnum.Credit
                         .AcType = .Accounts.AcType
                         .TrnType = BookingTrnTypeEnum.TransactionByTransfer
                         .Particulars = R("Particulars")

@@ -286,7 +286,8 @@ Public Class ReturnsJobTests
         Assert.Equal(head0 + 10000D, Balance(head, True))
 
         ' The second day's transfer of 1500 from the corporate account to the agent's, entered, saved and
-        ' passed: the corporate account is debited and the entry linked to its voucher.
+        ' passed: the corporate account is debited, the entry linked to its voucher, and the agent's account
+        ' credited.
         Dim payee As Double = OpenAccountAt(1001, "SWIFT COURIERS AGENT", otherBranch:=True)
         Dim trf As New bCMSCollectionTrans With {.TrnDate = #12/14/2026#, .BranchCode = 1001, .BatchId = batches(1), .CollAgentCode = agentNo,
             .TrnType = EnumClass.BookingTrnTypeEnum.TransactionByTransfer, .CrDR = EnumClass.TransactionNatureEnum.Credit, .AcNo = CLng(corporate),
@@ -298,6 +299,7 @@ Public Class ReturnsJobTests
             " and c.trntype = 3 and d.auto = c.dailyauto and d.branchcode = 1001 and d.trndate = c.trndate and d.acno = " & corporate)
         Assert.Equal(1500D, CDec(Assert.Single(debit.Rows.Cast(Of DataRow))("amount")))
         Assert.Equal(8500D, Balance(corporate))
+        Assert.Equal(1500D, Balance(payee))
     End Sub
 
     <Fact>
