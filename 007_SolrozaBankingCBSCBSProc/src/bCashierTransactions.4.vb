@@ -940,7 +940,7 @@ Partial Public Class bCashierTransactions
 
                             'generate teller gl a/c entry
                             blnRetFlag = .GenerateTellerAcEntry(mvarBranchCode, mvarTrnDate, _
-                                                                TellerGlAcno, IIf(OptionId = 14, TransactionNatureEnum.Debit, TransactionNatureEnum.Credit), mvarAmount, _
+                                                                TellerGlAcno, IIf(OptionId = 18, TransactionNatureEnum.Debit, TransactionNatureEnum.Credit), mvarAmount, _
                                                                 0, intBatchNo, mvarEntryNode, mvarCashierID, intDailyAuto, 0, 0)
                             If Not blnRetFlag Then
                                 ErrorStr = ErrorStr & "Error Generating Teller Voucher|"

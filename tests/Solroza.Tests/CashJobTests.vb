@@ -166,8 +166,9 @@ Public Class CashJobTests
 
     ' J03: the teller takes 100 US dollars (cashier option 14, the conversion voucher filled with the
     ' rate) and pays out the 8300 rupees (option 15, the conversion settled); each leg posts a voucher
-    ' to its currency's nostro head, and the nostro and teller heads move. The teller voucher the bank
-    ' parameters ask for is set for the scenario and put back after it.
+    ' to its currency's nostro head, and the nostro and teller heads move; then 100 dollars of an auction
+    ' bid taken out of the vault (option 18). The teller voucher the bank parameters ask for is set for the
+    ' scenario and put back after it.
     Private Shared Sub ConversionScenario()
         CreatePostingProcedures()
         SetPassingLimit(9, 100000D)
@@ -237,6 +238,24 @@ Public Class CashJobTests
             ' The legs, passed as they go in, move their heads: the dollar nostro credited and the dollar teller
             ' head debited with the 100 taken, the rupee nostro debited and the rupee teller head credited with the 8300 paid.
             Assert.Equal({was(0) + 100D, was(1) - 100D, was(2) - 8300D, was(3) + 8300D}, heads.Select(Function(h) Balance(h, True)).ToArray())
+
+            ' 100 dollars of a selected auction bid taken out of the vault (option 18): the auction head
+            ' is credited and the dollar teller head debited.
+            OpenHead(UsdAuction, "J03 AUCTION USD")
+            Dim usd As New bCurrency
+            Assert.True(usd.GetRecord("USD"))
+            If usd.AuctionGLAcNo <> UsdAuction Then
+                usd.AuctionGLAcNo = UsdAuction
+                Assert.True(usd.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+            End If
+            Dim bid As New bTrnSelectedBid With {.AuctionDate = WorkingDate, .AuctionNumber = 3, .LicenseNumber = "J03 LICENCE", .Amount = 100, .Rate = 83, .BranchCode = 1001}
+            Assert.True(bid.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Dim auction0 As Decimal = Balance(UsdAuction, True), teller0 As Decimal = Balance(UsdTellerGL, True)
+            Dim auction As bCashierTransactions = Counter(teller, terminal, 18, "USD", 100D)
+            auction.C100 = 1
+            auction.MYTrnSelectedBidObj = bid
+            Assert.True(auction.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), auction.ErrorStr)
+            Assert.Equal({auction0 + 100D, teller0 - 100D}, {Balance(UsdAuction, True), Balance(UsdTellerGL, True)})
         Finally
             bank = New bBankParameters
             Assert.True(bank.GetRecord())
@@ -245,7 +264,7 @@ Public Class CashJobTests
         End Try
     End Sub
 
-    Private Const UsdNostro As Double = 9999001000301, InrNostro As Double = 9999001000302, UsdTellerGL As Double = 9999001000303
+    Private Const UsdNostro As Double = 9999001000301, InrNostro As Double = 9999001000302, UsdTellerGL As Double = 9999001000303, UsdAuction As Double = 9999001000304
 
     ' A counter entry of the teller in a currency, as the client fills it for an option without an account.
     Private Shared Function Counter(ByVal teller As Integer, ByVal terminal As Short, ByVal optionId As Short, ByVal currency As String, ByVal amount As Decimal) As bCashierTransactions
