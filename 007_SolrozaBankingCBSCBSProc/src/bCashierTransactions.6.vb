@@ -179,18 +179,6 @@ Partial Public Class bCashierTransactions
                     GoTo RejectAlreadyDone
                 End If
 
-                ' The cashier record is written before any linked reversal runs. A later failure
-                ' exits through RejectNoConfirm, which does not restore these fields.
-                Me.Authorised = 1
-                Me.Status = 9
-                blnReject = True
-
-                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
-                    Reject = False
-                    ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0163") & "|"
-                    GoTo RejectNoConfirm
-                End If
-
 
                 '--------------- Status Change in transit tables -----------
 
@@ -428,6 +416,18 @@ Partial Public Class bCashierTransactions
 
                     End With
 
+                End If
+
+                ' The cashier record is written only after the linked reversals above succeed, so a
+                ' failure there leaves it unrejected and a retry runs them again.
+                Me.Authorised = 1
+                Me.Status = 9
+                blnReject = True
+
+                If Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update) = False Then
+                    Reject = False
+                    ErrorStr &= GetBusinessMessage(BusinessResource.CommonResource, "Msg0163") & "|"
+                    GoTo RejectNoConfirm
                 End If
 
             Else

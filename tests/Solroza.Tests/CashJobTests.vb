@@ -46,6 +46,14 @@ Public Class CashJobTests
         Assert.Equal(before.C500 + 2, after.C500)
         Assert.Equal(before.Credit + 1000D, after.Credit)
         Assert.Equal(before.ClosingBalance + 1000D, after.ClosingBalance)
+        ' A reject of the passed deposit fails at its passed voucher, and so does a second try: the drawer
+        ' keeps the notes.
+        For i As Integer = 1 To 2
+            Assert.False(New bCashierTransactions().Reject(1001, WorkingDate, dep.DailyAuto, dep.Auto, 1, 3))
+        Next
+        Dim kept As New bCashier
+        Assert.True(kept.GetRecordByCurrCode(1001, "INR", teller))
+        Assert.Equal(after.C500, kept.C500)
         Dim ac As New bAccounts
         Assert.True(ac.GetRecord(sb))
         Assert.Equal(1000D, ac.AccountMaster.ClearBalance)
