@@ -181,7 +181,6 @@ Partial Public Class bClearingTransactions
 
             blnPass = False
             blnReject = False
-            RejectTrn = True
 
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RejectTrn", gModuleName)

@@ -133,6 +133,9 @@ Public Class ClearingJobTests
         Dim first As New bClearingTransactions
         Assert.True(first.GetRecord(other.TrnAuto, WorkingDate, 1001))
         Assert.Equal(1S, first.Authorised)
+        ' A reject of a cheque that is not on the day's file fails, and the batch reports it.
+        Assert.False(New bClearingTransactions().RejectTrn(1001, 0, WorkingDate))
+        Assert.False(batch.PassTrnGlobally(EnumClass.TransactionPassRejectEnum.Reject, "1001^0^12/14/2026|"))
     End Sub
 
     <Fact>
