@@ -17,7 +17,7 @@ Public Class bCreditRatePattern
 	''' This is the ending date given to every newly created period. Closing a period replaces it
 	''' with the day before the next starting date.
 	''' </summary>
-	Private Const CONSTCRENDDATE As String = "31-Dec-2025"
+	Private Const CONSTCRENDDATE As String = "31-Dec-9999"
 
     ''' <summary>
     ''' Only EditMode makes InsertUpdateRecord log field-by-field changes.

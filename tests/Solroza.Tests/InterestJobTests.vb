@@ -109,8 +109,8 @@ Public Class InterestJobTests
     End Sub
 
     ' A savings credit rate pattern (bCreditRatePattern) entered from 1-Apr-2025 at 3.5%, then its rate
-    ' changed to 4% from 1-Oct-2025: the running period is closed the day before and a new one opened
-    ' (the class opens each period up to its fixed end, 31-Dec-2025, so the dates lie before it).
+    ' changed to 4% from 1-Oct-2025: the running period is closed the day before and a new one opened;
+    ' a change from 1-Jan-2027 closes that one in turn and opens a period that stays open.
     <Fact>
     Public Sub ACreditRatePatternsRateIsChangedFromADate()
         Client.Run(AddressOf RatePatternScenario)
@@ -131,6 +131,13 @@ Public Class InterestJobTests
         Assert.True(p.GetRecord(code, #10/1/2025#))
         Assert.Equal(4D, p.Rate1)
         Assert.Equal(1, p.Saving)
+        change.Rate1 = 4.5D
+        Assert.True(change.UpdateDateAndRateChange(code, #1/1/2027#))
+        Assert.True(p.GetRecord(code, #10/1/2025#))
+        Assert.Equal(#12/31/2026#, CDate(p.EndingDate))
+        Assert.True(p.GetRecord(code, #1/1/2027#))
+        Assert.True(CDate(p.EndingDate) > #1/1/2027#)
+        Assert.Equal(4.5D, p.Rate1)
     End Sub
 
     ' A prime lending rate (bPLRRate) under a new PLR pattern (type 2, bPatternMaster) is entered and
