@@ -306,7 +306,7 @@ Public Class bChargesMaster
             End If
             If rsMain.Rows.Count = 0 Then
                 IsExisting = False
-            Else : IsExisting = False
+            Else : IsExisting = True
             End If
         Catch ex As Exception
 

@@ -34,6 +34,8 @@ Public Class ChargesJobTests
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0212") &
                      bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0213"), bad.ErrorStr)
         ChequeBookCharge()
+        ' The entered charge is found existing.
+        Assert.True(New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgChequebookIssueCharges}.IsExisting(0))
 
         Dim income As Decimal = Balance(IncomeHead, True)
         Dim accounts(1) As Double
