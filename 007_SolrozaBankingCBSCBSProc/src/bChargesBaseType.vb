@@ -112,7 +112,7 @@ Public Class bChargesBaseType
             If rs.Rows.Count = 0 Then
                 IsExisting = False
             Else
-                IsExisting = False
+                IsExisting = True
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsExisting", gModuleName)

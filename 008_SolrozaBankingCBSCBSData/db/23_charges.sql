@@ -29,6 +29,14 @@ CREATE TABLE ChargesPatternMaster (
 )
 GO
 
+-- Charge base types (bChargesBaseType; dChargesBaseType reads and saves them by BaseTypeId).
+CREATE TABLE ChargesBaseType (
+  BaseTypeId smallint NOT NULL,
+  BaseTypeDesc varchar(100),
+  PRIMARY KEY (BaseTypeId)
+)
+GO
+
 -- Service tax heads (bsTaxMaster; Code numbered by dSTaxMaster).
 CREATE TABLE STaxMaster (
   Code smallint NOT NULL,

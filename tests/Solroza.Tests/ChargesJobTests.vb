@@ -34,8 +34,12 @@ Public Class ChargesJobTests
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0212") &
                      bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0213"), bad.ErrorStr)
         ChequeBookCharge()
-        ' The entered charge is found existing.
+        ' The entered charge is found existing, and so is a charge base type once entered.
         Assert.True(New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgChequebookIssueCharges}.IsExisting(0))
+        If Not New bChargesBaseType().GetRecord(23S) Then
+            Assert.True(New bChargesBaseType With {.BaseTypeId = 23, .BaseTypeDesc = "J23 BASE TYPE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Assert.True(New bChargesBaseType With {.BaseTypeId = 23}.IsExisting(0))
 
         Dim income As Decimal = Balance(IncomeHead, True)
         Dim accounts(1) As Double
