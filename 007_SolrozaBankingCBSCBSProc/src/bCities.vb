@@ -647,6 +647,7 @@ Public Class bCities
     ''' </summary>
     Private Sub FillRs()
         With rsMain.Rows(0)
+            .Item("Code") = Code
             ' An empty string or zero is written as DBNull, and FillProperties reads DBNull back
             ' as "" or 0. That way these values round-trip, but a stored 0 and a stored null
             ' cannot be told apart afterwards.
