@@ -704,6 +704,7 @@ Public Class bCities
             .Item("NameLocal") = IIf(NameLocal = "", DBNull.Value, NameLocal)
             .Item("InwardClgReturnGLAc") = IIf(InwardClgReturnGLAc = 0, DBNull.Value, InwardClgReturnGLAc)
             .Item("ECSDrRetGLAccount") = IIf(ECSDrRetGLAccount = 0, DBNull.Value, ECSDrRetGLAccount)
+            .Item("HOBranchCode") = IIf(HOBranchCode = 0, DBNull.Value, HOBranchCode)
             .Item("MICRFileName") = IIf(MICRFileName = "", DBNull.Value, MICRFileName)
             .Item("MICRRetFileName") = IIf(MICRRetFileName = "", DBNull.Value, MICRRetFileName)
             ' 0.0 and 0 compare the same for a Double, so this matches the zero test used for the

@@ -185,15 +185,18 @@ Public Class OrganisationJobTests
         Dim twin As New bCities With {.Code = 1, .Name = "MUMBAI AGAIN", .State = 1}
         Assert.False(twin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0294") & "|", twin.ErrorStr)
-        ' A city whose code is edited to a free one is stored under the new code.
+        ' A city whose code is edited to a free one is stored under the new code, with its edited head
+        ' office branch.
         Dim moved As Short = CodeOf(Function() New bCities().GetCityByState(state), "J02 MOVED CITY",
             Function() New bCities With {.Name = "J02 MOVED CITY", .State = state}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim edit As New bCities With {.AddEdit = EnumClass.AcAddEditEnum.Modify, .LastCorrectionOpr = 1, .NodeId = 3}
         Assert.True(edit.GetRecord(moved))
         Dim newCode As Short = CShort(Rows("select max(code) + 1 from cities").Rows(0)(0))
-        edit.Code = newCode
+        edit.Code = newCode : edit.HOBranchCode = 1001
         Assert.True(edit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
-        Assert.True(New bCities().GetRecord(newCode))
+        Dim editBack As New bCities
+        Assert.True(editBack.GetRecord(newCode))
+        Assert.Equal(1001D, editBack.HOBranchCode)
         Assert.False(New bCities().GetRecord(moved))
 
         Dim branch As New bBranchMaster
