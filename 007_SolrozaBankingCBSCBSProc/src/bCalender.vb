@@ -432,8 +432,7 @@ Public Class bCalender
                             Loop
                         Next ixCount1
                         For ixCount1 = 1 To Len(pWeekOffDays)
-                            If CShort(Mid(pWeekOffDays, ixCount1, 1)) = 1 Then
-                                Select Case ixCount1
+                                Select Case CShort(Mid(pWeekOffDays, ixCount1, 1))
                                     Case 1
                                         strChangeHistory = strChangeHistory & "Sunday,"
                                     Case 2
@@ -449,9 +448,10 @@ Public Class bCalender
 
                                     Case 6
                                         strChangeHistory = strChangeHistory & "Friday,"
+                                    Case 7
+                                        strChangeHistory = strChangeHistory & "Saturday,"
                                 End Select
 
-                            End If
                         Next ixCount1
                         If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
                         ' An explicit en-GB culture keeps the month abbreviation in the history
