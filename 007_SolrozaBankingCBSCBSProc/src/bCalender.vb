@@ -409,6 +409,7 @@ Public Class bCalender
                 Dim i_CountBanchCode As Short = 0
                 If strBranchCode.Length > 0 Then
                     For i_CountBanchCode = 0 To strBranchCode.Length - 1
+                        strChangeHistory = String.Empty
                         For ixCount1 = 1 To Len(pWeekOffDays)
                             iWeekCount = CShort(Mid(pWeekOffDays, ixCount1, 1))
                             iCurrentWeekDay = CShort(Microsoft.VisualBasic.Weekday(CDate(dStartDate)))

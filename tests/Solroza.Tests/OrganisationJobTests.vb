@@ -236,14 +236,15 @@ Public Class OrganisationJobTests
         Assert.Equal(999S, cal.HolidayCode)
         Assert.True(cal.GetRecordByHolidayDate(2, #1/31/2027#))
         Assert.False(New bCalender().GetRecordByHolidayDate(2, #1/4/2027#))
-        ' Mondays and Saturdays off in February (weekday digits 2 and 7): both are marked, and the
-        ' change log names both days.
-        Assert.True(cal.MarkWeeklyOffInMutlipleBranchs("2", "27", #2/1/2027#, #2/28/2027#))
+        ' Mondays and Saturdays off in February (weekday digits 2 and 7) for branches 2 and 3: both are
+        ' marked, and each branch's change log names both days once.
+        Assert.True(cal.MarkWeeklyOffInMutlipleBranchs("2,3", "27", #2/1/2027#, #2/28/2027#))
         Assert.True(cal.GetRecordByHolidayDate(2, #2/1/2027#))
         Assert.True(cal.GetRecordByHolidayDate(2, #2/6/2027#))
         Dim weekly As Func(Of Integer, String) = Function(b) CStr(Rows("select newdesc from changehistory where acno = " & b &
             " and newdesc like 'New Weekly from 01-Feb-2027%' order by auto desc").Rows(0)(0))
         Assert.Equal("New Weekly from 01-Feb-2027 to 28-Feb-2027:Monday,Saturday", weekly(2))
+        Assert.Equal("New Weekly from 01-Feb-2027 to 28-Feb-2027:Monday,Saturday", weekly(3))
 
         ' A program option open to levels 1-3 at every terminal, and a user of level 4 refused it.
         Dim opt As New bOptionList
