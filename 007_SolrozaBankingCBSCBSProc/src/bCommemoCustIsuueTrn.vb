@@ -347,8 +347,8 @@ Public Class bCommemoCustIsuueTrn
 
     ''' <summary>
     ''' Authorises the sale found by its daily auto number. It fails with ErrorStr set when the
-    ''' sale is missing or already authorised. On success it lowers branch stock by the sale's
-    ''' unit count, then saves the sale.
+    ''' sale is missing or already authorised. On success it saves the sale, then lowers branch
+    ''' stock by the sale's unit count.
     ''' </summary>
     Public Function Pass(ByVal pBranchID As Integer, ByVal pTrnDate As Object, ByVal pAutoNo As Integer, ByVal pSpr As Short, ByVal pAuthoNode As Short) As Boolean
         Pass = False
@@ -369,11 +369,11 @@ Public Class bCommemoCustIsuueTrn
             AuthoNode = pAuthoNode
             ' The authorisation time comes from this machine's local clock.
             AuthoTime = Now
-            ' The stock is reduced before the sale record is written, and the two are separate
-            ' saves. For example, a stock balance of 50 and a sale of 3 units leaves 47, and
-            ' that change is kept even if the save below returns False.
-            UpdateBrStockDetail(BranchCode, CommemoCode, NoOfUnits)
-            Return InsertUpdateRecord(DataUpdateEnum.Update)
+            ' The sale record is written first, and the stock is reduced only once that save
+            ' succeeds, so a failed save leaves the stock as it was. For example, a stock
+            ' balance of 50 and a sale of 3 units leaves 47.
+            If Not InsertUpdateRecord(DataUpdateEnum.Update) Then Return False
+            Return UpdateBrStockDetail(BranchCode, CommemoCode, NoOfUnits)
         Catch ex As Exception
             Throw LANVOVEXError(ex, "Pass", gModuleName)
         End Try
