@@ -282,13 +282,13 @@ Public Class bConsortiumLoanDtl
         Dim objData As dConsortiumLoanDtl
         Try
             objData = New dConsortiumLoanDtl
-            ' A new DataTable has no columns or rows, so outside daUpdate mode rsMain must
-            ' already hold the row to save, as loaded by GetRecord.
+            ' A new DataTable has no columns or rows, so in update mode rsMain must already
+            ' hold the row to save, as loaded by GetRecord.
             If rsMain Is Nothing Then rsMain = New DataTable
-            ' In daUpdate mode rsMain becomes the table GetRecord returns for key 0, and a
+            ' In insert mode rsMain becomes the table GetRecord returns for key 0, and a
             ' blank row is appended. FillRs fills Rows(0), which is that new row only when the
             ' fetched table was empty.
-            If UpdateMode = DataUpdateEnum.Update Then
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 lrow = rsMain.NewRow
                 rsMain.Rows.Add(lrow)

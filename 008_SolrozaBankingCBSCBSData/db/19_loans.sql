@@ -325,9 +325,10 @@ CREATE TABLE AssignmentListNotice3 (
 )
 GO
 
--- Member banks of a consortium loan (dConsortiumLoanDtl).
+-- Member banks of a consortium loan (dConsortiumLoanDtl; Auto numbered on the server, as the class
+-- sets it on Oracle only).
 CREATE TABLE ConsortiumLoanDtl (
-  Auto int NOT NULL, Acno numeric(18,0), Authorised smallint, BankName varchar(100), Address1 varchar(100),
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), Authorised smallint, BankName varchar(100), Address1 varchar(100),
   Address2 varchar(100), City varchar(50), PinCode varchar(10), ContactPerson varchar(50), EmailID varchar(100),
   ContactNo varchar(30), LoanGiven money, Opr smallint, EntryNode int, Spr smallint, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
 )

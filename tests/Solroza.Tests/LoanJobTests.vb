@@ -79,6 +79,19 @@ Public Class LoanJobTests
         Assert.True(disb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(100000D, CDec(disb.GetList(loan).Rows(0)("DisbAmount")))
 
+        ' A bank sharing the loan is entered from a fresh screen, then loaded and its share edited: the
+        ' loan has that one member bank, with the edited share.
+        Dim member As New bConsortiumLoanDtl With {.AcNo = loan, .BankName = "J19 CO-LENDER", .City = "PUNE", .LoanGiven = 40000D,
+            .Opr = 1, .EntryNode = 3}
+        Assert.True(member.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim share As New bConsortiumLoanDtl
+        Assert.True(share.GetRecord(CInt(share.GetList(loan).Rows(0)("Auto"))))
+        share.LoanGiven = 50000D
+        Assert.True(share.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim members As DataTable = share.GetList(loan)
+        Assert.Equal(1, members.Rows.Count)
+        Assert.Equal({"J19 CO-LENDER", "50000"}, {CStr(members.Rows(0)("BankName")), CDec(members.Rows(0)("LoanGiven")).ToString("0")})
+
         ' Its limit of 100000 (drawing power 100000) is entered and passed; a limit of no amount is refused.
         Dim nilLimit As bLimitAccount = Limit(loan, 0D)
         Assert.False(nilLimit.IsValid())
