@@ -154,8 +154,8 @@ Public Class bConsortiumMeetingDtl
     End Function
     ''' <summary>
     ''' Saves rsMain, then reloads the properties from Rows(0) so values the save leaves there,
-    ''' such as Auto, reach the caller. Outside daUpdate mode a prior GetRecord is required,
-    ''' because a new DataTable has no columns.
+    ''' such as Auto, reach the caller. In update mode a prior GetRecord is required, because
+    ''' a new DataTable has no columns.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim isSuccess As Boolean
@@ -165,9 +165,9 @@ Public Class bConsortiumMeetingDtl
         Try
             objData = New dConsortiumMeetingDtl
             If rsMain Is Nothing Then rsMain = New DataTable
-            ' rsMain becomes the table for key 0 with a blank row appended. FillRs writes
-            ' Rows(0), which is the new row only when that table was empty.
-            If UpdateMode = DataUpdateEnum.Update Then
+            ' In insert mode rsMain becomes the table for key 0 with a blank row appended.
+            ' FillRs writes Rows(0), which is the new row only when that table was empty.
+            If UpdateMode = DataUpdateEnum.Insert Then
                 GetRecord(0)
                 lrow = rsMain.NewRow
                 rsMain.Rows.Add(lrow)

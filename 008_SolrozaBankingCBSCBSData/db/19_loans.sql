@@ -333,9 +333,10 @@ CREATE TABLE ConsortiumLoanDtl (
   ContactNo varchar(30), LoanGiven money, Opr smallint, EntryNode int, Spr smallint, AuthoNode int, Status smallint, PRIMARY KEY (Auto)
 )
 GO
--- Meetings on a consortium loan (dConsortiumMeetingDtl).
+-- Meetings on a consortium loan (dConsortiumMeetingDtl; Auto numbered on the server, as the class
+-- sets it on Oracle only).
 CREATE TABLE ConsortiumMeetingDtl (
-  Auto int NOT NULL, Acno numeric(18,0), Meetingdate datetime, MeetingBy varchar(50), Remarks varchar(255),
+  Auto int IDENTITY(1,1) NOT NULL, Acno numeric(18,0), Meetingdate datetime, MeetingBy varchar(50), Remarks varchar(255),
   NextMeetingdate datetime, Opr smallint, EntryNode int, PRIMARY KEY (Auto)
 )
 GO

@@ -91,6 +91,17 @@ Public Class LoanJobTests
         Dim members As DataTable = share.GetList(loan)
         Assert.Equal(1, members.Rows.Count)
         Assert.Equal({"J19 CO-LENDER", "50000"}, {CStr(members.Rows(0)("BankName")), CDec(members.Rows(0)("LoanGiven")).ToString("0")})
+        ' The member banks' meeting is entered the same way, then loaded and its remarks edited.
+        Dim meeting As New bConsortiumMeetingDtl With {.AcNo = loan, .Meetingdate = WorkingDate, .MeetingBy = "J19 LEAD BANK",
+            .Remarks = "SHARES AGREED", .NextMeetingdate = WorkingDate.AddMonths(3), .Opr = 1, .EntryNode = 3}
+        Assert.True(meeting.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim minutes As New bConsortiumMeetingDtl
+        Assert.True(minutes.GetRecord(CInt(minutes.GetList(loan).Rows(0)("Auto"))))
+        minutes.Remarks = "SHARES SIGNED"
+        Assert.True(minutes.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim meetings As DataTable = minutes.GetList(loan)
+        Assert.Equal(1, meetings.Rows.Count)
+        Assert.Equal("SHARES SIGNED", CStr(meetings.Rows(0)("Remarks")))
 
         ' Its limit of 100000 (drawing power 100000) is entered and passed; a limit of no amount is refused.
         Dim nilLimit As bLimitAccount = Limit(loan, 0D)
