@@ -154,8 +154,9 @@ Partial Public Class bCustScriptBalanceMst
             End If
 
             ' Update mode adds no row, so row 0 must already exist from an earlier GetRecord that
-            ' found a record.
+            ' found a record. An insert clears the rows held before, so the added row is row 0.
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
 

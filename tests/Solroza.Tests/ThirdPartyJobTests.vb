@@ -162,6 +162,24 @@ Public Class ThirdPartyJobTests
         Assert.Equal({1, 3}, stored.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("Status"))).ToArray())
     End Sub
 
+    ' Two lots of a script bought by a customer, saved one after the other by the same object: both
+    ' lots are stored as bought.
+    <Fact>
+    Public Sub ASecondLotSavedByTheSameObjectIsStoredBesideTheFirst()
+        Client.Run(AddressOf ScriptLotsScenario)
+    End Sub
+
+    Private Shared Sub ScriptLotsScenario()
+        Dim cust As Integer = 1 + CInt(Rows("select coalesce(max(CustomerCode), 31000) from CustScriptBalanceMst").Rows(0)(0))
+        Dim lot As New bCustScriptBalanceMst With {.PISAuto = 1, .CustomerCode = cust, .TrnDate = WorkingDate, .ScriptCode = "J31SCRIPT",
+            .Qty = 100, .PurchaseRate = 20D, .Balance = 100}
+        Assert.True(lot.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        lot.PISAuto = 2 : lot.Qty = 80 : lot.PurchaseRate = 25D : lot.Balance = 80
+        Assert.True(lot.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim lots As DataTable = Rows("select PISAuto, Qty, Balance from CustScriptBalanceMst where CustomerCode = " & cust & " order by PISAuto")
+        Assert.Equal({"1:100:100", "2:80:80"}, lots.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & CInt(r(2))).ToArray())
+    End Sub
+
     ' A broker's last commission date, and nothing else, edited and saved: the change is logged with
     ' its old and new dates.
     <Fact>
