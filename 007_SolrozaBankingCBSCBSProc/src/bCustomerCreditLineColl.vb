@@ -98,7 +98,7 @@ Public Class bCustomerCreditLineColl
                 .InsertUpdateIndicator = pInsertUpdate
 
                 .NonFundAmount = pNonFundAmt
-                .UsedAmount = 0D
+                .UsedNonFundAmt = pUsedNonFundAmt
                 .GuaranteeMode = pGuaranteeMode
                 mcolCustCrColl.Add(objCustCR, CStr(lCrLineNo))
             End With

@@ -99,6 +99,18 @@ Public Class LimitJobTests
         Dim lineBack As New bCustomerCreditLine
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(50000D, lineBack.UsedAmount)
+        ' The line saved back as it stands through her list of lines (bCustomerCreditLineColl): the 50000
+        ' it has used stays.
+        Dim lines As New bCustomerCreditLineColl
+        With lineBack
+            Assert.True(lines.Add(1S, custNo, .BranchCode, .BankCrLineNo, .Purpose1From, .Purpose2From, .Purpose3From, .Purpose1To, .Purpose2To,
+                .Purpose3To, .Scheme1From, .Scheme2From, .Scheme3From, .Scheme1To, .Scheme2To, .Scheme3To, .Industry1From, .Industry2From,
+                .Industry3From, .Industry1To, .Industry2To, .Industry3To, .Amount, .Startdate, .EndDate, .UsedAmount, .Remarks, .CreateDate,
+                .LastModifiedDate, .Status, .Authorised, .OperatorID, .Supervisor, 1S, .NonFundAmount, .UsedNonFundAmt, .GuaranteeMode))
+        End With
+        Assert.True(lines.InsertUpdateRecord(), lines.ErrorStr)
+        Assert.True(lineBack.GetRecord(1, custNo))
+        Assert.Equal(50000D, lineBack.UsedAmount)
 
         ' 30000 within the drawing power passes; 30000 more would overdraw it and is refused as it is entered.
         Dim within As New bDailyTransactions With {.Supervisor = 1, .AuthorisationNode = 3}
