@@ -31,13 +31,13 @@ Partial Public Class bCustomerDefaultValues
 
 
     ''' <summary>
-    ''' Same Short range limit as the backing field: 32767 is the largest value that fits.
+    ''' An Integer like its backing field, so a six-digit pin fits.
     ''' </summary>
-    Public Property EmpOfficePincode() As Short
+    Public Property EmpOfficePincode() As Integer
         Get
             EmpOfficePincode = mvarEmpOfficePincode
         End Get
-        Set(ByVal Value As Short)
+        Set(ByVal Value As Integer)
             mvarEmpOfficePincode = Value
         End Set
     End Property

@@ -175,10 +175,9 @@ Partial Public Class bCustomerDefaultValues
     Private mvarEmpOfficeAdd3 As String
     Private mvarEmpOfficeCity As Short
     ''' <summary>
-    ''' As a Short this drops leading zeros and holds at most 32767. Assigning 56001 throws
-    ''' OverflowException.
+    ''' As an Integer this drops leading zeros, as ChmPin and SecPin do.
     ''' </summary>
-    Private mvarEmpOfficePincode As Short
+    Private mvarEmpOfficePincode As Integer
     Private mvarGrandFather As String
     Private mvarFirstName As String
     Private mvarMiddleName As String

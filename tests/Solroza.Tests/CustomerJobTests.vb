@@ -77,6 +77,25 @@ Public Class CustomerJobTests
         Assert.Equal(noCust.GetBusinessMessage(BusinessCommon.BusinessResource.CustomerResource, "CustMsg0117"), noCust.ErrorStr)
     End Sub
 
+    ' The values new customers of a base type start with, their employer office's six-digit pin
+    ' among them, saved and read back; the base type's row is taken out after.
+    <Fact>
+    Public Sub ABaseTypesDefaultEmployerPinOfSixDigitsIsSavedAndReadBack()
+        Client.Run(AddressOf DefaultValuesScenario)
+    End Sub
+
+    Private Shared Sub DefaultValuesScenario()
+        Dim db As New Db
+        Dim baseType As Short = CShort(db.Scalar("SELECT COALESCE(MAX(CustBaseType), 90) + 1 FROM CustomerDefaultValues"))
+        Dim pin As Integer = 560001
+        Dim defaults As New bCustomerDefaultValues With {.CustBaseType = baseType, .EmployerName = "PORT TRUST", .EmpOfficePincode = pin}
+        Assert.True(defaults.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bCustomerDefaultValues
+        Assert.True(back.GetRecord(baseType))
+        Assert.Equal({"PORT TRUST", "560001"}, {back.EmployerName, CStr(back.EmpOfficePincode)})
+        db.Execute("DELETE FROM CustomerDefaultValues WHERE CustBaseType = " & baseType)
+    End Sub
+
     ' One signature object reads a customer with a photo, then one saved without: the second
     ' customer's photo stays empty, also after the object saves it.
     <Fact>
