@@ -113,7 +113,7 @@ Public Class bCustomerCreditLineColl
     End Function
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Return Nothing
+        Return mcolCustCrColl.GetEnumerator
     End Function
 
     Public Sub RemoveContents()

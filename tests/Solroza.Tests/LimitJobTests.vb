@@ -99,8 +99,8 @@ Public Class LimitJobTests
         Dim lineBack As New bCustomerCreditLine
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(50000D, lineBack.UsedAmount)
-        ' The line saved back as it stands through her list of lines (bCustomerCreditLineColl): the 50000
-        ' it has used stays.
+        ' The line saved back as it stands through her list of lines (bCustomerCreditLineColl), which lists
+        ' it with the 50000 it has used: the 50000 stays.
         Dim lines As New bCustomerCreditLineColl
         With lineBack
             Assert.True(lines.Add(1S, custNo, .BranchCode, .BankCrLineNo, .Purpose1From, .Purpose2From, .Purpose3From, .Purpose1To, .Purpose2To,
@@ -108,6 +108,7 @@ Public Class LimitJobTests
                 .Industry3From, .Industry1To, .Industry2To, .Industry3To, .Amount, .Startdate, .EndDate, .UsedAmount, .Remarks, .CreateDate,
                 .LastModifiedDate, .Status, .Authorised, .OperatorID, .Supervisor, 1S, .NonFundAmount, .UsedNonFundAmt, .GuaranteeMode))
         End With
+        Assert.Equal({50000D}, lines.Cast(Of bCustomerCreditLine)().Select(Function(l) l.UsedAmount).ToArray())
         Assert.True(lines.InsertUpdateRecord(), lines.ErrorStr)
         Assert.True(lineBack.GetRecord(1, custNo))
         Assert.Equal(50000D, lineBack.UsedAmount)
