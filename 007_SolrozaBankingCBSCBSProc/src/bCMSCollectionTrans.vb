@@ -961,7 +961,7 @@ Public Class bCMSCollectionTrans
     End Function
 
     ''' <summary>
-    ''' Posts each cash entry through one bDailyTransactions object that is reused for every row. An
+    ''' Posts each cash entry through a bDailyTransactions object that is reused from row to row. An
     ''' empty or missing list counts as success. Failures on individual rows go into ErrorStr, and
     ''' the function still returns True.
     ''' </summary>
@@ -986,9 +986,9 @@ Public Class bCMSCollectionTrans
                     If Not lRetValue Then
 
                         ' Messages are appended with a '|' separator. The row is skipped and gets
-                        ' no DailyAuto.
+                        ' no DailyAuto; the next row gets a fresh object.
                         ErrorStr &= "Account Number not found|"
-                        objTxn = Nothing
+                        objTxn = New bDailyTransactions
                         Continue For
 
                     Else
@@ -1116,7 +1116,7 @@ Public Class bCMSCollectionTrans
 
                         If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ErrorStr = objClamas.ErrorStr
-                            objClamas = Nothing
+                            objClamas = New bClearingTransactions
                         Else
                             ' Stores the clearing transaction number on the entry so that it is
                             ' saved with the batch.
@@ -1164,7 +1164,7 @@ Public Class bCMSCollectionTrans
                     If Not lRetValue Then
 
                         ErrorStr &= "Account Number not found|"
-                        objTxn = Nothing
+                        objTxn = New bDailyTransactions
                         Continue For
 
                     Else

@@ -300,6 +300,24 @@ Public Class ReturnsJobTests
         Assert.Equal(1500D, CDec(Assert.Single(debit.Rows.Cast(Of DataRow))("amount")))
         Assert.Equal(8500D, Balance(corporate))
         Assert.Equal(1500D, Balance(payee))
+
+        ' The second day's cash, whose first voucher names an account that does not exist (type 99 at
+        ' branch 1001) and the other three the corporate account: the pass notes the unknown account,
+        ' skips that entry and posts the three after it.
+        For i As Integer = 1 To 4
+            Dim e As New bCMSCollectionTrans With {.TrnDate = #12/14/2026#, .BranchCode = 1001, .BatchId = batches(1), .CollAgentCode = agentNo,
+                .TrnType = EnumClass.BookingTrnTypeEnum.Cash, .CrDR = EnumClass.TransactionNatureEnum.Credit, .AcNo = If(i = 1, 1001099999999L, CLng(corporate)),
+                .Amount = 2500D, .Particulars = "CMS CASH DAY 2 " & i, .OPR = 1, .EntryNode = 3, .EntryTime = Now}
+            Assert.True(e.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Dim day2 As New bCMSCollectionTrans
+        Assert.True(day2.SaveBatch(batches(1), EnumClass.BookingTrnTypeEnum.Cash), day2.ErrorStr)
+        Assert.True(day2.PassRejectBatch(1, batches(1), EnumClass.BookingTrnTypeEnum.Cash, 2, 4, Now), day2.ErrorStr)
+        Assert.Contains("Account Number not found|", day2.ErrorStr)
+        Dim linked As DataTable = Rows("select d.amount from cmscollectiontrans c, dailytransactions d where c.batchid = " & batches(1) &
+            " and c.trntype = 1 and d.auto = c.dailyauto and d.branchcode = 1001 and d.trndate = c.trndate and d.acno = " & corporate)
+        Assert.Equal(3, linked.Rows.Count)
+        Assert.Equal(16000D, Balance(corporate))
     End Sub
 
     <Fact>
