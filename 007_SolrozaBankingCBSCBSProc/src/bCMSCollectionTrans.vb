@@ -961,7 +961,7 @@ Public Class bCMSCollectionTrans
     End Function
 
     ''' <summary>
-    ''' Posts each cash entry through one bDailyTransactions object that is reused for every row. An
+    ''' Posts each cash entry through a bDailyTransactions object that is reused from row to row. An
     ''' empty or missing list counts as success. Failures on individual rows go into ErrorStr, and
     ''' the function still returns True.
     ''' </summary>
@@ -986,9 +986,9 @@ Public Class bCMSCollectionTrans
                     If Not lRetValue Then
 
                         ' Messages are appended with a '|' separator. The row is skipped and gets
-                        ' no DailyAuto.
+                        ' no DailyAuto; the next row gets a fresh object.
                         ErrorStr &= "Account Number not found|"
-                        objTxn = Nothing
+                        objTxn = New bDailyTransactions
                         Continue For
 
                     Else
@@ -1116,7 +1116,7 @@ Public Class bCMSCollectionTrans
 
                         If Not .InsertUpdateRecord(DataUpdateEnum.Insert) Then
                             ErrorStr = objClamas.ErrorStr
-                            objClamas = Nothing
+                            objClamas = New bClearingTransactions
                         Else
                             ' Stores the clearing transaction number on the entry so that it is
                             ' saved with the batch.
@@ -1151,7 +1151,9 @@ Public Class bCMSCollectionTrans
 
         Try
 
-            If IsNothing(dt) OrElse dt.Rows.Count > 0 Then Return True
+            objTxn = New bDailyTransactions
+
+            If IsNothing(dt) OrElse dt.Rows.Count = 0 Then Return True
 
             For Each R In dt.Rows
 
@@ -1162,7 +1164,7 @@ Public Class bCMSCollectionTrans
                     If Not lRetValue Then
 
                         ErrorStr &= "Account Number not found|"
-                        objTxn = Nothing
+                        objTxn = New bDailyTransactions
                         Continue For
 
                     Else
@@ -1202,7 +1204,7 @@ Public Class bCMSCollectionTrans
                         .AcNo = R("TrfAcno")
                         .Amount = R("Amount")
                         .BranchCode = R("BranchCode")
-                        .CrDr = TransactionNatureEnum.TransferCredit
+                        .CrDr = TransactionNatureEnum.Credit
                         .AcType = .Accounts.AcType
                         .TrnType = BookingTrnTypeEnum.TransactionByTransfer
                         .Particulars = R("Particulars")

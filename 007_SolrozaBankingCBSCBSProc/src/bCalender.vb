@@ -409,6 +409,7 @@ Public Class bCalender
                 Dim i_CountBanchCode As Short = 0
                 If strBranchCode.Length > 0 Then
                     For i_CountBanchCode = 0 To strBranchCode.Length - 1
+                        strChangeHistory = String.Empty
                         For ixCount1 = 1 To Len(pWeekOffDays)
                             iWeekCount = CShort(Mid(pWeekOffDays, ixCount1, 1))
                             iCurrentWeekDay = CShort(Microsoft.VisualBasic.Weekday(CDate(dStartDate)))
@@ -432,8 +433,7 @@ Public Class bCalender
                             Loop
                         Next ixCount1
                         For ixCount1 = 1 To Len(pWeekOffDays)
-                            If CShort(Mid(pWeekOffDays, ixCount1, 1)) = 1 Then
-                                Select Case ixCount1
+                                Select Case CShort(Mid(pWeekOffDays, ixCount1, 1))
                                     Case 1
                                         strChangeHistory = strChangeHistory & "Sunday,"
                                     Case 2
@@ -449,9 +449,10 @@ Public Class bCalender
 
                                     Case 6
                                         strChangeHistory = strChangeHistory & "Friday,"
+                                    Case 7
+                                        strChangeHistory = strChangeHistory & "Saturday,"
                                 End Select
 
-                            End If
                         Next ixCount1
                         If CorrectedBranchCode = 0 Then CorrectedBranchCode = 9999
                         ' An explicit en-GB culture keeps the month abbreviation in the history

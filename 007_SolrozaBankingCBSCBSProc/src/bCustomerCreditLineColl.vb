@@ -98,7 +98,7 @@ Public Class bCustomerCreditLineColl
                 .InsertUpdateIndicator = pInsertUpdate
 
                 .NonFundAmount = pNonFundAmt
-                .UsedAmount = 0D
+                .UsedNonFundAmt = pUsedNonFundAmt
                 .GuaranteeMode = pGuaranteeMode
                 mcolCustCrColl.Add(objCustCR, CStr(lCrLineNo))
             End With
@@ -113,7 +113,7 @@ Public Class bCustomerCreditLineColl
     End Function
 
     Public Function GetEnumerator() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-        Return Nothing
+        Return mcolCustCrColl.GetEnumerator
     End Function
 
     Public Sub RemoveContents()

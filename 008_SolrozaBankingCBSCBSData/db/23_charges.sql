@@ -21,6 +21,22 @@ CREATE TABLE ChargesMaster (
 )
 GO
 
+-- Charges patterns (bChargesPatternMaster; dChargesPatternMaster reads and updates them by Code).
+CREATE TABLE ChargesPatternMaster (
+  Code int NOT NULL,
+  Description varchar(100),
+  PRIMARY KEY (Code)
+)
+GO
+
+-- Charge base types (bChargesBaseType; dChargesBaseType reads and saves them by BaseTypeId).
+CREATE TABLE ChargesBaseType (
+  BaseTypeId smallint NOT NULL,
+  BaseTypeDesc varchar(100),
+  PRIMARY KEY (BaseTypeId)
+)
+GO
+
 -- Service tax heads (bsTaxMaster; Code numbered by dSTaxMaster).
 CREATE TABLE STaxMaster (
   Code smallint NOT NULL,

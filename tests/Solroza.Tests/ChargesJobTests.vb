@@ -34,6 +34,12 @@ Public Class ChargesJobTests
         Assert.Equal(bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0212") &
                      bad.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0213"), bad.ErrorStr)
         ChequeBookCharge()
+        ' The entered charge is found existing, and so is a charge base type once entered.
+        Assert.True(New bChargesMaster With {.ChargesNo = EnumCharges.ChargesEnum.chgChequebookIssueCharges}.IsExisting(0))
+        If Not New bChargesBaseType().GetRecord(23S) Then
+            Assert.True(New bChargesBaseType With {.BaseTypeId = 23, .BaseTypeDesc = "J23 BASE TYPE"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Assert.True(New bChargesBaseType With {.BaseTypeId = 23}.IsExisting(0))
 
         Dim income As Decimal = Balance(IncomeHead, True)
         Dim accounts(1) As Double
@@ -254,6 +260,52 @@ Public Class ChargesJobTests
         Assert.Equal(25D, New bChargeCalc().GetChgForPatSubPat_ValueFinder(0, BlockPattern, SubPattern, pl, 2500D))
     End Sub
 
+    ' Charges worked out on closing an SB account that holds 1000, over the quarter after its opening day, by
+    ' the engine and by its ARS copy: 2 a started block of 100 of the balance, 20; 1% of the balance in the
+    ' band above 500 (the band up to 500 charging nothing), 10; a flat 25, whether the rule walks the quarter
+    ' or takes the span at once. The ARS copy's cash withdrawal charge on 3 withdrawals of 5000 takes 5 a
+    ' withdrawal from the band 5000 falls in, 15, not the first band's 1%.
+    <Fact>
+    Public Sub ClosingChargesAreWorkedOutOnTheBalanceAndItsBand()
+        Client.Run(AddressOf ClosingScenario)
+    End Sub
+
+    Private Shared Sub ClosingScenario()
+        CreatePostingProcedures()
+        FourDigitBranch(Br, "J23 BRANCH")
+        OpenHead(IncomeHead, "J23 CHARGES INCOME", Br)
+        OpenHead(FundHead, "J23 FUNDING", Br)
+        Dim blocks As Decimal()() = {New Decimal() {0D, 1000000D, 0D, 100D, 2D, 0D}}
+        Dim bands As Decimal()() = {New Decimal() {0D, 500D, 0D, 0D, 0D, 0D}, New Decimal() {501D, 1000000D, 0D, 0D, 0D, 1D}}
+        Dim flat As Decimal()() = {New Decimal() {0D, 1000000D, 25D, 0D, 0D, 0D}}
+        SlabCharge(2331, 3, EnumClass.ChgCalBaseTypeEnum.BasisAmount, 2, blocks)
+        SlabCharge(2332, 3, EnumClass.ChgCalBaseTypeEnum.AllWithDrawalEntry, 2, bands)
+        SlabCharge(2333, 7, 0, 2, flat)
+        SlabCharge(2334, 7, 0, 1, flat)
+        SlabCharge(2335, 3, EnumClass.ChgCalBaseTypeEnum.CashReceiptEntryByVouchNo, 2, blocks)
+        SlabCharge(2336, 3, EnumClass.ChgCalBaseTypeEnum.WithdrawalAmount, 2, bands)
+        SlabCharge(2337, 1, EnumClass.ChgCalBaseTypeEnum.CashWithdrawals, 0,
+                   {New Decimal() {0D, 1000D, 0D, 0D, 0D, 1D}, New Decimal() {1001D, 1000000D, 0D, 1D, 5D, 0D}}, "0")
+        Dim sb As Double = OpenAccountAt(Br, "J23 CLOSING CUSTOMER")
+        TransferAt(Br, FundHead, sb, 1000D, "J23 OPENING")
+
+        Dim quarter As Date = #3/14/2027#
+        For Each c As Decimal() In {New Decimal() {2331, 20}, New Decimal() {2332, 10}, New Decimal() {2333, 25}, New Decimal() {2334, 25}}
+            Dim calc As New bChargeCalc With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
+                .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
+            Dim found As String = ""
+            Assert.Equal(c(1), calc.fCalculateChargesForAcClose(sb, found))
+        Next
+        For Each c As Decimal() In {New Decimal() {2335, 20}, New Decimal() {2336, 10}, New Decimal() {2333, 25}, New Decimal() {2334, 25}}
+            Dim ars As New bChargeCalcARS With {.StartChargeNo = CInt(c(0)), .EndChargeNo = CInt(c(0)), .StartBranch = Br, .EndBranch = Br,
+                .StartAcType = 10, .EndAcType = 10, .Startdate = WorkingDate, .EndDate = quarter, .ApplyDate = quarter, .IsCalForPeriodical = 1}
+            Dim found As String = ""
+            Assert.Equal(c(1), ars.fCalculateChargesForAcClose(sb, found))
+        Next
+        Dim pl As Double
+        Assert.Equal(15D, New bChargeCalcARS().TrnChgForAmtnBT(sb, Br, "001", 2337, 5000D, 3, WorkingDate, pl))
+    End Sub
+
     ' An instrument commission pattern of a base 10 plus a percentage: 1% on 1000 gives 20; above
     ' 1000 it is 1.8% rounded to tens, so 2000 gives 36 rounded to 40, 50 with the base.
     <Fact>
@@ -290,6 +342,24 @@ Public Class ChargesJobTests
         Dim c As New bCommission With {.ChargesID = CShort(occ), .PaternCode = 92, .PaternName = "J23 TWO SLABS", .ToRS = 100000D, .Base = 10D}
         Assert.True(c.InsertUpdateRecord(CInt(occ), "J23 TWO SLABS", slabs))
         Assert.Equal(2, New bCommission().GetList(occ, "J23 TWO SLABS").Rows.Count)
+    End Sub
+
+    ' A charges pattern entered under a code already in use is refused: the screen keeps the
+    ' description typed, and the stored pattern stays as it was, with no other row beside it.
+    <Fact>
+    Public Sub APatternEnteredUnderACodeInUseLeavesTheStoredOneAsItWas()
+        Client.Run(AddressOf PatternCodeScenario)
+    End Sub
+
+    Private Shared Sub PatternCodeScenario()
+        Dim code As Long = CLng(New Db().Scalar("select coalesce(max(Code), 0) + 1 from ChargesPatternMaster"))
+        Dim first As New bChargesPatternMaster With {.Code = code, .Description = "J23 MONTHLY", .CorrectedOpr = 1, .CorrectedNode = 3}
+        Assert.True(first.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim again As New bChargesPatternMaster With {.Code = code, .Description = "J23 QUARTERLY", .CorrectedOpr = 1, .CorrectedNode = 3}
+        Assert.ThrowsAny(Of Exception)(Function() again.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal("J23 QUARTERLY", again.Description)
+        Dim stored As DataTable = Rows("select Code, Description from ChargesPatternMaster where Code = " & code)
+        Assert.Equal({"J23 MONTHLY"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Description"))).ToArray())
     End Sub
 
     ' A service tax of a flat 5 (no rate) with an add-on item of 2%: the tax is the flat 5. The add-on's
@@ -337,6 +407,41 @@ Public Class ChargesJobTests
             slabs.Rows.Add(row)
         Next
         Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, slabs))
+    End Sub
+
+    ' Charge no (not periodical when given "0") set for SB accounts of the branch's grade every fifth period
+    ' under pattern no, sub-pattern 001: its rule (the amount it is applied on, its base, its period) and its
+    ' slabs, each {from, to, flat, block, block charge, percentage}. Once.
+    Private Shared Sub SlabCharge(ByVal no As Short, ByVal applyAmtType As Short, ByVal baseType As Integer, ByVal period As Short,
+                                  ByVal slabs As Decimal()(), Optional ByVal isPeriodical As String = "")
+        Dim chg As New bChargesMaster
+        If chg.GetRecord(no) Then Return
+        chg = New bChargesMaster With {.ChargesNo = no, .Description = "J23 CHARGE " & no, .GroupCode = EnumClass.ChgGroupEnum.Closing,
+            .IsPeriodical = isPeriodical, .IsApplicable = 1, .Operator1 = 1}
+        Assert.True(chg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim sp As New bChargesSubPattern With {.PatternNo = CStr(no), .SubPatternNo = "001", .Description = "J23 CHARGE " & no,
+            .ApplyAmtType = applyAmtType, .BaseType = CShort(baseType), .Period = period, .Operator1 = 1}
+        Assert.True(sp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), sp.ErrorStr)
+        Dim slab As New bChargesSubPatternSlab
+        Dim rows As DataTable = slab.GetEmptySlab()
+        For Each band As Decimal() In slabs
+            Dim row As DataRow = rows.NewRow()
+            row("PatternNo") = CStr(no) : row("SubPatternNo") = "001" : row("EffFrom") = WorkingDate : row("EffTo") = #12/31/2099#
+            row("SlabFrom") = band(0) : row("SlabTo") = band(1) : row("Flat") = band(2) : row("BlockNo") = band(3) : row("BlockCharge") = band(4)
+            row("Percentage") = band(5) : row("Fixed") = 0 : row("Free") = 0 : row("PerUnitCharge") = 0 : row("Minimum") = 0 : row("Maximum") = 0
+            rows.Rows.Add(row)
+        Next
+        Assert.True(slab.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, rows))
+        Dim branch As New bBranchMaster
+        Assert.True(branch.GetRecord(Br))
+        Dim applied As New DataTable
+        For Each c As String In {"ChargesNo", "PatternNo", "Frequency", "PLAcNo", "CurrencyCode"}
+            applied.Columns.Add(c)
+        Next
+        applied.Rows.Add(no, CStr(no), 5, IncomeHead, "INR")
+        Dim setFor As New bBrGradeAcTypeCharges With {.BranchGrade = CStr(CShort(Val(branch.BranchGrade))), .AcType = 10}
+        setFor.LetAppliedChargesNo(applied)
+        Assert.True(setFor.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
     End Sub
 
     ' Charge 5 passed; service tax head with a 10% pattern; sub-pattern 23/1 with a flat 50 slab and

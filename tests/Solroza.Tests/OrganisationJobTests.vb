@@ -185,6 +185,19 @@ Public Class OrganisationJobTests
         Dim twin As New bCities With {.Code = 1, .Name = "MUMBAI AGAIN", .State = 1}
         Assert.False(twin.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0294") & "|", twin.ErrorStr)
+        ' A city whose code is edited to a free one is stored under the new code, with its edited head
+        ' office branch.
+        Dim moved As Short = CodeOf(Function() New bCities().GetCityByState(state), "J02 MOVED CITY",
+            Function() New bCities With {.Name = "J02 MOVED CITY", .State = state}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim edit As New bCities With {.AddEdit = EnumClass.AcAddEditEnum.Modify, .LastCorrectionOpr = 1, .NodeId = 3}
+        Assert.True(edit.GetRecord(moved))
+        Dim newCode As Short = CShort(Rows("select max(code) + 1 from cities").Rows(0)(0))
+        edit.Code = newCode : edit.HOBranchCode = 1001
+        Assert.True(edit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim editBack As New bCities
+        Assert.True(editBack.GetRecord(newCode))
+        Assert.Equal(1001D, editBack.HOBranchCode)
+        Assert.False(New bCities().GetRecord(moved))
 
         Dim branch As New bBranchMaster
         Dim exists As Boolean = branch.GetRecord(2)
@@ -223,6 +236,15 @@ Public Class OrganisationJobTests
         Assert.Equal(999S, cal.HolidayCode)
         Assert.True(cal.GetRecordByHolidayDate(2, #1/31/2027#))
         Assert.False(New bCalender().GetRecordByHolidayDate(2, #1/4/2027#))
+        ' Mondays and Saturdays off in February (weekday digits 2 and 7) for branches 2 and 3: both are
+        ' marked, and each branch's change log names both days once.
+        Assert.True(cal.MarkWeeklyOffInMutlipleBranchs("2,3", "27", #2/1/2027#, #2/28/2027#))
+        Assert.True(cal.GetRecordByHolidayDate(2, #2/1/2027#))
+        Assert.True(cal.GetRecordByHolidayDate(2, #2/6/2027#))
+        Dim weekly As Func(Of Integer, String) = Function(b) CStr(Rows("select newdesc from changehistory where acno = " & b &
+            " and newdesc like 'New Weekly from 01-Feb-2027%' order by auto desc").Rows(0)(0))
+        Assert.Equal("New Weekly from 01-Feb-2027 to 28-Feb-2027:Monday,Saturday", weekly(2))
+        Assert.Equal("New Weekly from 01-Feb-2027 to 28-Feb-2027:Monday,Saturday", weekly(3))
 
         ' A program option open to levels 1-3 at every terminal, and a user of level 4 refused it.
         Dim opt As New bOptionList
