@@ -160,16 +160,10 @@ Partial Public Class bDailyTransactions
                 Exit Function
             End If
 
-            ' Each record is split on "^". Field 0 is the deposit number and field 4 is the
-            ' transaction auto. The loop stops at UBound - 1, so the element after the last "|" is
-            ' never processed.
-            vArr1 = Split(dtBalances.Rows.Count, "|")
-            For i = 0 To UBound(vArr1) - 1
-                vArr2 = Split(vArr1(i), "^")
-                ' Val gives 0 for non-numeric text, where DeleteTransferBatch uses CInt, which
-                ' throws instead.
-                intDepositNumber = Val(vArr2(0)) 'DepositNo
-                intTrnAuto = Val(vArr2(4)) 'Trn_Auto
+            ' Each row of the scroll gives the entry's auto (field 0) and its branch code (field 4).
+            For Each vArr2 In dtBalances.Rows
+                intDepositNumber = Val(vArr2(0)) 'auto
+                intTrnAuto = Val(vArr2(4)) 'branchcode
 
                 ' The flag is set before each MarkForDeletion call and cleared only after the
                 ' whole loop.
@@ -185,7 +179,7 @@ Partial Public Class bDailyTransactions
                     ErrorStr = ErrorStr & String.Format(GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0425"), intDepositNumber, "|", pScrollID) & "|"
                     Exit Function
                 End If
-            Next i
+            Next
 
             blnDelFromTrfBatch = False '(V2.0.0)
 

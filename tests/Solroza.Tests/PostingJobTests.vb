@@ -28,9 +28,14 @@ Public Class PostingJobTests
 
         Dim passed As Integer = EnterBatch(300D)
         Dim rejected As Integer = EnterBatch(45D)
-        ' A third batch is deleted unpassed: its shadow amounts go back.
+        ' A third batch is marked for deletion by a clerk (passing level 0), both entries, then deleted
+        ' unpassed: its shadow amounts go back.
+        Dim third As Integer = EnterBatch(20D)
+        Dim mark As New bDailyTransactions
+        Assert.True(mark.MarkDeletionTransferBatch(1001, WorkingDate, third, Clerk(), 3), mark.ErrorStr)
+        Assert.Equal(2, Rows("select auto from dailytransactions where deleteflag = 1 and status = 0 and branchcode = 1001 and scrollid = " & third).Rows.Count)
         Dim del As New bDailyTransactions
-        Assert.True(del.DeleteTransferBatch(1001, EnterBatch(20D), WorkingDate, 0, 1, 3), del.ErrorStr)
+        Assert.True(del.DeleteTransferBatch(1001, third, WorkingDate, 0, 1, 3), del.ErrorStr)
         Dim dr1 As New bGLPL, cr1 As New bGLPL
         dr1.GetRecord(DrHead) : cr1.GetRecord(CrHead)
         Assert.Equal(dr0.ShadowDr + 345D, dr1.ShadowDr)
@@ -217,6 +222,18 @@ Public Class PostingJobTests
         Assert.True(found)
         Assert.Equal(750D, back.ClosingBalance)
     End Sub
+
+    ' A clerk with passing level 0, entered once.
+    Private Shared Function Clerk() As Integer
+        Dim user As New bUsers
+        If Not user.GetRecordbyAlphacode("j07clerk") Then
+            user = New bUsers With {.AlphaCode = "j07clerk", .Name = "J07 CLERK", .BranchCode = 1001, .LogInBranch = 1001,
+                .PassingLevel = 0, .ChangeFrequency = 30, .Password = "Clerk@123"}
+            Assert.True(user.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            Assert.True(user.GetRecordbyAlphacode("j07clerk"))
+        End If
+        Return user.Code
+    End Function
 
     ' Dr DrHead / Cr CrHead for the amount, entered as one transfer scroll; gives the scroll number.
     Private Shared Function EnterBatch(ByVal amount As Decimal) As Integer
