@@ -310,14 +310,14 @@ Public Class bDeliveryChennels
                     Else
                         lRs = l_bDepositMaster.GetList(pAcno, False, False, False)
                         If Trim(CStr(lRs.Rows.Count)) <> "" Then
-                            l_ChildAccounts = Split(CStr(lRs.Rows.Count), "|")
-                            For i = 0 To UBound(l_ChildAccounts) - 1
-                                lChildAcDetails = Split(CStr(l_ChildAccounts(i)), "^")
-                                rpClearBal = CDec(rpClearBal + (Val(lChildAcDetails(1)) + _
-                                                Val(lChildAcDetails(8))) - (Val(lChildAcDetails(9)) + _
-                                                Val(lChildAcDetails(10)) + Val(lChildAcDetails(11))))
+                            ' Each deposit adds its amount and interest, less part withdrawals, interest
+                            ' paid and tax; an empty column counts as 0.
+                            For Each lChildAcDetails In lRs.Rows
+                                rpClearBal = CDec(rpClearBal + (Val(lChildAcDetails(1) & "") + _
+                                                Val(lChildAcDetails(8) & "")) - (Val(lChildAcDetails(9) & "") + _
+                                                Val(lChildAcDetails(10) & "") + Val(lChildAcDetails(11) & "")))
                                 rpName = l_bAccounts.Name
-                            Next 'i
+                            Next
                         End If
                     End If '<> BDS_TYPE
                 End With

@@ -91,6 +91,36 @@ Public Class CardJobTests
         Next
     End Sub
 
+    ' A balance enquiry through the ATM on an FD account (base type 6) with deposits of 10000 and 5000
+    ' gives their sum as the clear balance, with the account's name.
+    <Fact>
+    Public Sub ABalanceEnquiryOnAnFDAccountGivesItsDepositsTogether()
+        Client.Run(AddressOf FdBalanceScenario)
+    End Sub
+
+    Private Shared Sub FdBalanceScenario()
+        Dim ho As New bDelCnlHoRights
+        If Not ho.GetRecord() Then
+            ho.ATM = 1 : ho.eBanking = 1 : ho.Trn2OtherAcs = 1 : ho.Trn2OtherLimit = 50000D : ho.Trn2OtherLevel = 2
+            Assert.True(ho.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim cust As Integer = NewCustomer(1001, "MEERA NAIR", "MS")
+        Dim fd As Double = OpenAccountAt(1001, "MEERA NAIR", 20, cust, ClientSetup.Checker(), True)
+        For Each amount As Decimal In {10000D, 5000D}
+            Dim dm As New bDepositMaster With {.BranchCode = 1001, .Acno = fd, .Scheme = 20, .DepositAmount = amount, .DepositDate = WorkingDate,
+                .DateOfDeposit = WorkingDate, .PeriodMonth = 12, .Status = EnumClass.AccountStatusEnum.OpenAccount,
+                .InterestRate = 7.5D, .MaturityDate = WorkingDate.AddMonths(12), .InterestIndicator = 2, .MaturityAmount = amount * 1.075D}
+            Assert.True(dm.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Next
+        Assert.True(New bDeliveryChannelRights With {.CustNo = cust, .Acno = fd, .ATM = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim clear, clg, dp, shCr, shDr, wFund, net, limit As Decimal
+        Dim sanc As Object = Nothing, renew As Object = Nothing, name As Object = Nothing
+        Dim enquiry As New bDeliveryChennels
+        Assert.True(enquiry.GetBalance(EnumClass.eDeliveryChannels.DelChnlATM, 0, fd, clear, clg, dp, shCr, shDr, wFund, net, limit, sanc, renew, name), enquiry.ErrorStr)
+        Assert.Equal(15000D, clear)
+        Assert.Equal("MEERA NAIR", CStr(name))
+    End Sub
+
     ' Two mobile providers added one after the other from the same screen object: each is stored with
     ' its own name, and the first is renamed from a fresh screen.
     <Fact>
