@@ -436,8 +436,8 @@ Partial Public Class bDailyTransactions
                 Exit Function
             End If
 
-            ' After this point the flag only turns False, at either failed insert. Both inserts
-            ' must succeed before the repayment status changes.
+            ' After this point the flag only turns False, when the repayment record is not found or
+            ' at either failed insert. Both inserts must succeed before the repayment status changes.
             MarkLoanPrincipleReversal = True
             ' Get the original amount and value days of the given reno which has to be reversed
             If (objRep.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True) Then
@@ -523,6 +523,8 @@ Partial Public Class bDailyTransactions
                     objRep.Status = EnumClass.TransactionStatusEnum.Reversed
                     objRep.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 End If
+            Else
+                MarkLoanPrincipleReversal = False
             End If  'If (objRep.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) = True) Then
             'Create the special tran row with particulars field contains repaydet
             'bTrnSpl with narration,all four ams for the rep no and date can be stored with a scroll no

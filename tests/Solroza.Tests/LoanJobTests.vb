@@ -128,6 +128,10 @@ Public Class LoanJobTests
         Assert.Equal(WorkingDate, CDate(paidOut("ActualDate")))
         Assert.True(disb.GenerateDisbVoucher(WorkingDate, CLng(loan), CLng(sb), 2, 1, 1, 3, Br, "", "", 0D, "", "", 0D, ""), disb.ErrorStr)
         Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
+        ' A reversal of 500 of the paid-out principal against a repayment not on file for the date posts
+        ' nothing and is not reported done.
+        Assert.False(New bDailyTransactions().MarkLoanPrincipleReversal(Br, loan, sb, 999999, WorkingDate, 500D, 1, 3))
+        Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
 
         ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
         Dim first As DataRow = sch.Rows(0)
