@@ -39,7 +39,7 @@ Partial Public Class uDailyTransactions
                 GoTo LastLine
             End If
 
-            ' If the original record is not found, nothing is posted and True is returned.
+            ' If the original record is not found, nothing is posted and False is returned.
             MarkLoanPrincipleReversal = True
             If objLoan.GetRecord(vrOrgTrnDate, lgOrgRecNo, lgBranchId) Then
                 AcNo = dblOrgAcno
@@ -110,6 +110,8 @@ Partial Public Class uDailyTransactions
                     MarkLoanPrincipleReversal = False
                     RaiseEvent NotifyEventMsg(GetBusinessMessage(BusinessResource.TransResource, "Trn0515"))
                 End If
+            Else
+                MarkLoanPrincipleReversal = False
             End If
 
         Catch ex As Exception
