@@ -178,15 +178,16 @@ Partial Public Class bDailyTransactions
                     End If
 
                     '----- UPDATE CPCS DETAILS TABLE
-                    cpcsObj.Status = EnumClass.CPCSStatus.Live
+                    ' The bill goes Live only when both legs of the margin transfer were posted.
+                    If mvarIsSuccessfull Then
+                        cpcsObj.Status = EnumClass.CPCSStatus.Live
 
-                    cpcsObj.PaymentDate = mvarTrnDate
-                    cpcsObj.PaymentNode = mvarAuthorisationNode
-                    cpcsObj.PaymentOpr = mvarSupervisor
+                        cpcsObj.PaymentDate = mvarTrnDate
+                        cpcsObj.PaymentNode = mvarAuthorisationNode
+                        cpcsObj.PaymentOpr = mvarSupervisor
 
-                    ' Runs whether or not the postings succeeded. The posting result reaches the
-                    ' caller only through the return value.
-                    cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                        cpcsObj.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                    End If
 
                 ElseIf VoucherType = EnumClass.VoucherTypesEnum.InternalReceipt Then
 
