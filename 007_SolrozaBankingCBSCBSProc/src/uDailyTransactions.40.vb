@@ -406,20 +406,22 @@ Partial Public Class uDailyTransactions
                         .Particulars = "CPCS Margin Transfer From A/c No : " & CStr(lngCurrentAcNo)
                         .ServiceTaxVoucherInfo = ""
                         ' The result is the debit leg's insert, and it stays False if the credit
-                        ' leg fails. Either way the bill is still saved as paid below.
+                        ' leg fails. Only when it is True is the bill saved as paid below.
                         GenerateCPCSTransactions = .InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert)
 
                     End If
 
                 End With
 
-                With objCBills
-                    .Status = 1
-                    .PaymentDate = mvarTrnDate
-                    .PaymentNode = mAuthoNode
-                    .PaymentOpr = mSupervisor
-                    .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
-                End With
+                If GenerateCPCSTransactions Then
+                    With objCBills
+                        .Status = 1
+                        .PaymentDate = mvarTrnDate
+                        .PaymentNode = mAuthoNode
+                        .PaymentOpr = mSupervisor
+                        .InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
+                    End With
+                End If
 
             ElseIf Me.VoucherType = EnumClass.VoucherTypesEnum.CPCSRedemption Then
                 ' The receive details are set before the interest check, so every exit below saves
