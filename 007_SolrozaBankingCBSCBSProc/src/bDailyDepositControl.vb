@@ -652,12 +652,14 @@ Public Class bDailyDepositControl
 
     Public Function PassReject(ByVal pntPassReject As TransactionPassRejectEnum, ByVal pSpr As Short) As Boolean
         Try
-            ' GetRecord is called with the default reason GetRecord_Other, so it does not check
-            ' the status here. PassReject itself does not require the record to be pending.
-            If GetRecord(GetRecordConditionEnum.GetRecord_ForUpdate) Then
+            ' Only a pending record (status null or 0) is loaded, so an authorised one is not
+            ' passed or rejected again.
+            If GetRecord(GetRecordConditionEnum.Only_UnAuthorised) Then
                 If pntPassReject = TransactionPassRejectEnum.Pass Then
                     Supervisor = pSpr
-                    IsAuthorised = 0
+                    IsAuthorised = 1
+                    Status = AuthorisedEnum.Authorised
+                    rsMain.Rows(0)("IsAuthorised") = IsAuthorised
                 Else
                     Supervisor = pSpr
                     IsAuthorised = 0

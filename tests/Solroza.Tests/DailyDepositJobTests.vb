@@ -42,6 +42,10 @@ Public Class DailyDepositJobTests
         Assert.True(scheme.GetRecordByAccountType(30, EnumClass.GetRecordConditionEnum.All_Records))
         Assert.Equal(CommissionHead, scheme.PLCommissionAc)
         Assert.Equal(Checker(), scheme.Supervisor)
+        ' Passed, the scheme is authorised, listed as such, and cannot be passed again.
+        Assert.Equal(CByte(EnumClass.AuthorisedEnum.Authorised), scheme.Status)
+        Assert.Single(scheme.GetList().Select("PLCommissionAc = " & CommissionHead))
+        Assert.False(New bDailyDepositControl().PassReject(EnumClass.TransactionPassRejectEnum.Pass, CShort(Checker())))
 
         ' An agent without a name is refused by the code's check; then entered and passed by the checker.
         Dim agent As New bDailyAgent With {.BranchCode = Br, .Code = 9071, .AccountCode = sb, .CollectionAccount = sb}
