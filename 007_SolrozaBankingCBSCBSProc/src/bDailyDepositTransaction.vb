@@ -22,7 +22,7 @@ Public Class bDailyDepositTransaction
     Private mvarAcno As Double 'local copy
     Private mvarSerialNumber As Short 'local copy
     Private mvarAgentCode As Integer 'local copy
-    Private mvarEntryDate As Date 'local copy
+    Private mvarEntryDate As Object 'local copy
     Private mvarTransactionAmount As Decimal 'local copy
     Private mvarTransactionDate As Object 'local copy
     Private mvarStatus As Short 'local copy

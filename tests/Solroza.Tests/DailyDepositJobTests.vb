@@ -106,6 +106,13 @@ Public Class DailyDepositJobTests
         Assert.True(dm.GetRecord(dd2, 1))
         Assert.Equal(70D, dm.DepositAmount)
         Assert.Equal(1S, dm.PaidInstallment)
+
+        ' A collection row saved without its import date loads, the date left empty.
+        Call New Db().Execute("delete from DailyDepositTransaction where Auto = 32001")
+        Call New Db().Execute("insert into DailyDepositTransaction (Auto, TransactionAmount, Status) values (32001, 10, 9)")
+        trn = New bDailyDepositTransaction
+        Assert.True(trn.GetRecord(32001S))
+        Assert.True(IsDBNull(trn.EntryDate))
     End Sub
 
     <Fact>
