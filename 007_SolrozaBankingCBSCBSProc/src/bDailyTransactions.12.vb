@@ -19,7 +19,7 @@ Partial Public Class bDailyTransactions
 
             ' This block uses the stored mvarAuto rather than TrnAuto. At authorisation it runs
             ' only for an insert.
-            If VoucherType = EnumClass.ModuleTypesEnum.AccountsEntry _
+            If VoucherTakenFrom = EnumClass.ModuleTypesEnum.AccountsEntry _
                 And mvarCrDr = EnumClass.TransactionNatureEnum.Both _
                 And (TrnProcessType = EnumClass.TransProcessEnum.DataEntry _
                 Or TrnProcessType = EnumClass.TransProcessEnum.Verification _

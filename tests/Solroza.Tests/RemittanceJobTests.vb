@@ -105,6 +105,13 @@ Public Class RemittanceJobTests
         Dim marked As New bTrnRemitDetails
         Assert.True(marked.GetRecordByAlphaNumDate(EnumClass.RemittanceParam.DemandDraft, Series, first + 1, WorkingDate, amount))
         Assert.Equal(CInt(EnumClass.BCPOStatusEnum.IS_LD), CInt(marked.InstrumentStatus))
+
+        ' A voucher entered at the counter with both sides in one voucher gets its remittance row.
+        Dim ptr As bDailyTransactions = Voucher(Br, DDHead, EnumClass.TransactionNatureEnum.Both, 300D, "J13 COUNTER")
+        ptr.VoucherTakenFrom = EnumClass.ModuleTypesEnum.AccountsEntry
+        ptr.TrnProcessType = EnumClass.TransProcessEnum.DataEntry
+        Assert.True(ptr.InsertUpdateRecord(), ptr.ErrorStr)
+        Assert.Equal("PTR", CStr(Rows("select subtrcode from trnremitdetails where branchcode = " & Br & " and auto = " & ptr.TrnAuto).Rows(0)(0)))
     End Sub
 
     ' A constituent bank shown on the screen, then a new bank entered from it: the new bank is stored
