@@ -377,6 +377,11 @@ valid_233:
                                 .CurrencyRate = Me.CurrencyRate
                                 lResult = .InsertUpdateRecord(DataUpdateEnum.Insert)
                             End With
+                            If lResult = False Then
+                                ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.TransResource, "Trn0239") & "|"
+                                chktransapprovalforrejection = False
+                                GoTo ExitFunction
+                            End If
                             If IRCharges > 0 And AccountNo > 0 Then
                                 lResult = GenerateIRChargesVouchers(Me.AcNo, AccountNo, Me.BranchCode, Me.Amount, IRCharges, lSupervisor, lAuthorisationNode, Me.TrnDate, Me.ChequeDate, Me.ChequeNumber)
                             End If
