@@ -295,8 +295,8 @@ Public Class bDailyDepositTransaction
     End Function
 
     ''' <summary>
-    ''' FillRs writes into the first row of rsMain, so a row must already be loaded by GetRecord
-    ''' before this call.
+    ''' FillRs writes into the first row of rsMain, so an update needs a row loaded by GetRecord
+    ''' before this call. An insert writes a new row under the next Auto number.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim lobjAccess As dDailyDepositTransaction
@@ -313,7 +313,11 @@ Public Class bDailyDepositTransaction
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
+                rsMain = lobjAccess.GetRecord(0, "", Nothing)
                 drNew = rsMain.NewRow()
+                mvarAuto = lobjAccess.GetNextAutoNo("DailyDepositTransaction")
+                drNew("Auto") = mvarAuto
+                rsMain.Rows.Add(drNew)
             End If
 
 

@@ -113,6 +113,14 @@ Public Class DailyDepositJobTests
         trn = New bDailyDepositTransaction
         Assert.True(trn.GetRecord(32001S))
         Assert.True(IsDBNull(trn.EntryDate))
+
+        ' One collection row saved through its properties is stored under a number of its own.
+        Dim one As New bDailyDepositTransaction With {.BranchCode = Br, .Acno = dd1, .SerialNumber = 1, .TransactionAmount = 5D, .Status = 9, .Operator_Renamed = 1}
+        Assert.True(one.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        trn = New bDailyDepositTransaction
+        Assert.True(trn.GetRecord(CShort(one.Auto_Renamed)))
+        Assert.Equal(dd1, trn.Acno)
+        Assert.Equal(5D, trn.TransactionAmount)
     End Sub
 
     <Fact>
