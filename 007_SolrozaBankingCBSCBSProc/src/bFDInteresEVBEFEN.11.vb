@@ -294,9 +294,9 @@ Partial Public Class bFDInteresEVBEFEN
 
                 Else
 
-                    ' Compound growth over whole periods. For 100000 at 8% quarterly over 4
-                    ' periods: 100000*1.02^4 - 100000 = 8243.22.
-                    TotalDepSlabArea = ((Amount * ((1 + ((intFreq / 1200) * Rate)) ^ prowcount)) - Amount)
+                    ' Balance after compound growth over whole periods. For 100000 at 8% quarterly
+                    ' over 4 periods: 100000*1.02^4 = 108243.22. The principal is taken off below.
+                    TotalDepSlabArea = (Amount * ((1 + ((intFreq / 1200) * Rate)) ^ prowcount))
 
                     If iDays = 0 Then
 

@@ -203,6 +203,19 @@ Public Class DepositJobTests
             .IntDate = WorkingDate, .WorkingDate = WorkingDate, .Operator_Renamed = 1}.CalculateInt())
     End Sub
 
+    <Fact>
+    Public Sub ACumulativeDepositsInterestIsItsCompoundedBalanceLessThePrincipal()
+        Client.Run(AddressOf CumulativeInterestScenario)
+    End Sub
+
+    ' 100000 on FD type 20 at 8% compounded quarterly for 12 months and no days: 100000 * 1.02^4 - 100000
+    ' = 8243.22 (at a branch with no type parameters, so to the paisa).
+    Private Shared Sub CumulativeInterestScenario()
+        Dim from As Date = #4/1/2026#
+        Assert.Equal(8243.22D, New bFDInteresEVBEFEN().GetInterestNonCumm(EnumClass.TDNatureEnum.FixedDeposit, 20, 100000D, 12, 0, from,
+            from.AddMonths(12), 8D, 1, 2, False, 0D, branchcode:=9998))
+    End Sub
+
     ' At the deposit branch (DailyDepositJobTests.Br): an SB account funded with 20000 from a GL head by
     ' transfer; two FDs of 12 months on pattern 16, each entered with its deposit row and credited by a
     ' passed transfer from the SB account: 10000 made today, 5000 made 7 months ago. Both balances follow.
