@@ -289,8 +289,8 @@ Partial Public Class bFDInteresEVBEFEN
 
     Private Function ChkDailyProdWithCtrl(ByVal pCurCurrentProduct As Decimal) As Decimal
         Try
-            ' A value of -1 means no cap. MaxAmountForInterest is only compared when the
-            ' installment cap gives a value.
+            ' A value of -1 means no cap, and the product is returned unchanged.
+            ' MaxAmountForInterest is only compared when the installment cap gives a value.
             Dim lTmpMaxAmount As Decimal = -1
             With objAcType
                 If IsDBNull(.MaxInstallmentForInterest) Or .MaxInstallmentForInterest = 0 Then
@@ -312,6 +312,8 @@ Partial Public Class bFDInteresEVBEFEN
                 Else
                     ChkDailyProdWithCtrl = lTmpMaxAmount
                 End If
+            Else
+                ChkDailyProdWithCtrl = pCurCurrentProduct
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)
