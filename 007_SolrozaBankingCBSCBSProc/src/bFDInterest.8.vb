@@ -371,7 +371,7 @@ Partial Public Class bFDInterest
     Private Function ChkDailyProdWithCtrl(ByVal pCurCurrentProduct As Decimal) As Decimal
         Dim vMaxAllowableProductAmount As Decimal
         Try
-            ' -1 means no instalment-based cap has been set.
+            ' -1 means no instalment-based cap has been set, and the product is returned unchanged.
             vMaxAllowableProductAmount = -1
             With objAcType
                 If IsDBNull(.MaxInstallmentForInterest) Or .MaxInstallmentForInterest = 0 Then
@@ -394,6 +394,8 @@ Partial Public Class bFDInterest
                 Else
                     ChkDailyProdWithCtrl = vMaxAllowableProductAmount
                 End If
+            Else
+                ChkDailyProdWithCtrl = pCurCurrentProduct
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)

@@ -370,16 +370,18 @@ Partial Public Class bFDInterest_Old
                     End If
                 End If
             End With
-            ' -1 means no cap. The amount cap is applied only when an installment cap was set,
-            ' since -1 is never greater than a positive MaxAmountForInterest. Example: 12
-            ' installments x 500 = 6000, lowered to a 5000 amount cap, so a product of 7000
-            ' returns 5000.
+            ' -1 means no cap: the product is returned unchanged. The amount cap is applied only
+            ' when an installment cap was set, since -1 is never greater than a positive
+            ' MaxAmountForInterest. Example: 12 installments x 500 = 6000, lowered to a 5000
+            ' amount cap, so a product of 7000 returns 5000.
             If lDailyProdCtrl <> -1 Then
                 If pCurCurrentProduct < lDailyProdCtrl Then
                     ChkDailyProdWithCtrl = pCurCurrentProduct
                 Else
                     ChkDailyProdWithCtrl = lDailyProdCtrl
                 End If
+            Else
+                ChkDailyProdWithCtrl = pCurCurrentProduct
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "ChkDailyProdWithCtrl", g_modName)
