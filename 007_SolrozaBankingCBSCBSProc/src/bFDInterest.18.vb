@@ -131,6 +131,7 @@ Partial Public Class bFDInterest
                         ' Assigning to an Integer rounds half to even, so 5 months gives 2.
                         NoOfMonths = NoOfMonths / 2
                     ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.HalfYearly Then
+                        NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
                         NoOfMonths = NoOfMonths / 3
                     End If
 
@@ -387,6 +388,7 @@ NextIn:
                         NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
                         NoOfMonths = NoOfMonths / 2
                     ElseIf objDeposit.InstallmentFrequency = DepositInterestFrequencyEnum.HalfYearly Then
+                        NoOfMonths = DateDiff(DateInterval.Month, (objDeposit.DepositDate), datew) + 1
                         NoOfMonths = NoOfMonths / 3
                     End If
 
