@@ -140,6 +140,8 @@ Public Class bEmployeeMaster
                 Call GetRecord(Code, 0, 0)
             End If
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
+                ' The rows held before are cleared, so the added row is the row 0 that FillRs fills.
+                rsMain.Rows.Clear()
                 Dim drNewRow As DataRow = rsMain.NewRow
                 rsMain.Rows.Add(drNewRow)
             End If

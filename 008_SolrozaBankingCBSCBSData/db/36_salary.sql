@@ -250,3 +250,10 @@ CREATE TABLE LoanPaymentFromSalaryInvalid (
   RefEntryRemarks varchar(200)
 )
 GO
+-- Staff of the organisations served (bEmployeeMaster / dEmployeeMaster), one row per code, department
+-- and organisation.
+CREATE TABLE EmployeeMaster (
+  Code varchar(20) NOT NULL, DepartmentCode int NOT NULL, OrgCode int NOT NULL, OrgMobileNo varchar(20),
+  AmtRecoverable money, Saction varchar(100), CustNo int, PRIMARY KEY (Code, DepartmentCode, OrgCode)
+)
+GO

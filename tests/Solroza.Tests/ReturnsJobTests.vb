@@ -491,6 +491,23 @@ Public Class ReturnsJobTests
 
     Private Const SalaryHead As Double = 9999001003601
 
+    ' Two staff of an organisation entered one after the other from the same screen: both are stored
+    ' as entered.
+    <Fact>
+    Public Sub ASecondEmployeeEnteredFromTheSameScreenIsStoredBesideTheFirst()
+        Client.Run(AddressOf EmployeeScenario)
+    End Sub
+
+    Private Shared Sub EmployeeScenario()
+        Dim org As Integer = 1 + CInt(Rows("select coalesce(max(OrgCode), 36000) from EmployeeMaster").Rows(0)(0))
+        Dim screen As New bEmployeeMaster With {.Code = "E1", .DepartmentCode = 1, .OrgCode = org, .OrgMobileNo = "9820000001", .CustNo = 11}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        screen.Code = "E2" : screen.OrgMobileNo = "9820000002" : screen.CustNo = 12
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim staff As DataTable = New bEmployeeMaster().GetList(1, org)
+        Assert.Equal({"E1:9820000001:11", "E2:9820000002:12"}, staff.Rows.Cast(Of DataRow).Select(Function(r) r("Code") & ":" & r("OrgMobileNo") & ":" & r("CustNo")).ToArray())
+    End Sub
+
     <Fact>
     Public Sub TwoCustomerRequestsWaitAndTheDeliveredOneIsNoLongerPending()
         Client.Run(AddressOf RequestScenario)
