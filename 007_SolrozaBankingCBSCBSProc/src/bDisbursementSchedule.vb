@@ -304,7 +304,7 @@ Partial Public Class bDisbursementSchedule
                 'Check if the A/c is a loan account
                 If DbAccounts.BaseType = 5 Then
                     'Now check Sum of all the disbursement amounts are not greater than the drawing power
-                    For lnIDisbNo = 0 To Disbursement.Count
+                    For lnIDisbNo = 1 To Disbursement.Count
                         DBDisbSumAmt = DBDisbSumAmt + Disbursement.Item(lnIDisbNo).DisbAmount
                     Next
                     ' This check compares against the account master Limit, not the

@@ -112,6 +112,13 @@ Public Class LoanJobTests
         Assert.True(lmt.IsValid(), lmt.ErrorStr)
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, Br, loan, 1S, 2))
+        ' The schedule as a screen holds it is checked against that limit: 100000 and a further
+        ' 50000 are beyond it.
+        Dim sched As New bDisbursementSchedule With {.Acno = loan}
+        sched.Disbursement.Add(CLng(loan), 1, WorkingDate, 100000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
+        sched.Disbursement.Add(CLng(loan), 2, WorkingDate.AddDays(30), 50000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
+        Assert.False(sched.IsValid())
+        Assert.Equal(sched.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0581"), sched.ErrorStr)
 
         ' The scheduled 100000 is paid out to the SB account by the disbursement voucher (mode 2,
         ' transfer): Dr loan / Cr SB, the loan leg passed by the supervisor.
