@@ -134,10 +134,10 @@ Public Class bEmployeeMaster
         Try
             objData = New dEmployeeMaster
             ' On an object that was never loaded, a lookup by Code with department and
-            ' organisation 0 gives rsMain the table's columns before a row is added.
+            ' organisation 0 gives rsMain the table's columns before a row is added. The
+            ' properties keep the values the caller set.
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                Call GetRecord(Code, 0, 0)
+                rsMain = objData.GetRecord(Code, 0, 0, "")
             End If
             If UpdateMode = Enums.EnumClass.DataUpdateEnum.Insert Then
                 ' The rows held before are cleared, so the added row is the row 0 that FillRs fills.

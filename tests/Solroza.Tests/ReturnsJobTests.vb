@@ -506,6 +506,14 @@ Public Class ReturnsJobTests
         Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim staff As DataTable = New bEmployeeMaster().GetList(1, org)
         Assert.Equal({"E1:9820000001:11", "E2:9820000002:12"}, staff.Rows.Cast(Of DataRow).Select(Function(r) r("Code") & ":" & r("OrgMobileNo") & ":" & r("CustNo")).ToArray())
+
+        ' A code kept at no department and organisation, entered for this organisation from a fresh
+        ' screen, is stored with the values entered; the kept one stays as it was.
+        Dim code As String = "J36-" & org
+        Assert.True(New bEmployeeMaster With {.Code = code, .OrgMobileNo = "9820000003"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bEmployeeMaster With {.Code = code, .DepartmentCode = 1, .OrgCode = org, .OrgMobileNo = "9820000004", .CustNo = 13}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim kept As DataTable = Rows("select OrgCode, OrgMobileNo, CustNo from EmployeeMaster where Code = '" & code & "' order by OrgCode")
+        Assert.Equal({"0:9820000003:", org & ":9820000004:13"}, kept.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)).ToArray())
     End Sub
 
     <Fact>
