@@ -322,6 +322,7 @@ Partial Public Class bDisbursementSchedule
                 ErrorStr = GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0583")
                 GoTo NoUpdate
             End If
+            IsValid = True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsValid", g_modName)
         End Try

@@ -112,10 +112,11 @@ Public Class LoanJobTests
         Assert.True(lmt.IsValid(), lmt.ErrorStr)
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, Br, loan, 1S, 2))
-        ' The schedule as a screen holds it is checked against that limit: 100000 and a further
-        ' 50000 are beyond it.
+        ' The schedule as a screen holds it is checked against that limit: 100000 is within it, and
+        ' a further 50000 is not.
         Dim sched As New bDisbursementSchedule With {.Acno = loan}
         sched.Disbursement.Add(CLng(loan), 1, WorkingDate, 100000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
+        Assert.True(sched.IsValid(), sched.ErrorStr)
         sched.Disbursement.Add(CLng(loan), 2, WorkingDate.AddDays(30), 50000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
         Assert.False(sched.IsValid())
         Assert.Equal(sched.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0581"), sched.ErrorStr)
