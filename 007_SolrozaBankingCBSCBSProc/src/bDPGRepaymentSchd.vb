@@ -29,7 +29,7 @@ Public Class bDPGRepaymentSchd
 	Private mvarInstallmentPaidDate As Object ' Local copy
 	Private mvarInstamentPaidBy As String ' Local copy
 	Private mvarInstrumentNo As String ' Local copy
-	Private rsMain As New DataTable
+	Private rsMain As DataTable
 
 
 	Public Property Auto_Renamed() As Integer

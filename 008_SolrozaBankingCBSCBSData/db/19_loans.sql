@@ -1014,3 +1014,18 @@ ALTER TABLE LoanRebate ADD PeriodTo datetime
 GO
 ALTER TABLE LoanRebate ADD Opr int
 GO
+-- The repayment schedule of a deferred payment guarantee, one row per instalment (bDPGRepaymentSchd,
+-- bGuaranteeIssue; dDPGRePaymentSchd numbers added rows by max(Auto)+1).
+CREATE TABLE DPGRepaymentSchd (
+  Auto int NOT NULL,
+  Acno numeric(18,0),
+  GuaranteeNo int,
+  InstallmentNo smallint,
+  InstallmentAmount money,
+  InstallmentDueDate datetime,
+  InstallmentPaidDate datetime,
+  InstamentPaidBy varchar(50),
+  InstrumentNo varchar(50),
+  PRIMARY KEY (Auto)
+)
+GO

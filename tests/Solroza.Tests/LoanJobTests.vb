@@ -227,6 +227,21 @@ Public Class LoanJobTests
         Assert.Equal(before, Rows("select auto from dailytransactions where acno in (1001050000001, 1001010000001)").Rows.Count)
     End Sub
 
+    ' An instalment of a guarantee's repayment schedule, entered on a fresh object, is stored and read back.
+    <Fact>
+    Public Sub AGuaranteeRepaymentInstalmentEnteredOnAFreshObjectIsStored()
+        Client.Run(AddressOf RepaymentInstalmentScenario)
+    End Sub
+
+    Private Shared Sub RepaymentInstalmentScenario()
+        Dim inst As New bDPGRepaymentSchd With {.Acno = 1001050000001, .GuaranteeNo = 7, .InstallmentNo = 1,
+            .InstallmentAmount = 2500.5D, .InstallmentDueDate = WorkingDate.AddMonths(1), .InstallmentPaidDate = DBNull.Value}
+        Assert.True(inst.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bDPGRepaymentSchd
+        Assert.True(back.GetRecord(CInt(Rows("select max(Auto) from DPGRepaymentSchd").Rows(0)(0))))
+        Assert.Equal({"7", "1", "2500.50"}, {CStr(back.GuaranteeNo), CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
+    End Sub
+
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the
     ' account's parts initialised first, as the code's own callers pass one.
     Friend Shared Sub PassAccount(ByVal acno As Double)
