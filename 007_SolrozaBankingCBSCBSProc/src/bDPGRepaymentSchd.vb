@@ -203,9 +203,9 @@ Public Class bDPGRepaymentSchd
 
 			lData = New dDPGRePaymentSchd
 			If rsMain Is Nothing Then rsMain = New DataTable : GetRecord(0)
-			' In insert mode a blank row is appended before FillRs copies the properties into
-			' the table.
-			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow())
+			' In insert mode a blank row is put first, as FillRs copies the properties into
+			' row 0.
+			If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.InsertAt(rsMain.NewRow(), 0)
 			FillRs()
 
 			bResult = lData.InsertUpdateRecord(rsMain)

@@ -240,6 +240,15 @@ Public Class LoanJobTests
         Dim back As New bDPGRepaymentSchd
         Assert.True(back.GetRecord(CInt(Rows("select max(Auto) from DPGRepaymentSchd").Rows(0)(0))))
         Assert.Equal({"7", "1", "2500.50"}, {CStr(back.GuaranteeNo), CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
+
+        ' The next instalment entered on the same object is stored beside the first, which keeps its values.
+        Dim first As Integer = back.Auto_Renamed
+        inst.InstallmentNo = 2 : inst.InstallmentAmount = 3000D
+        Assert.True(inst.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(back.GetRecord(first))
+        Assert.Equal({"1", "2500.50"}, {CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
+        Assert.True(back.GetRecord(first + 1))
+        Assert.Equal({"7", "2", "3000.00"}, {CStr(back.GuaranteeNo), CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
     End Sub
 
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the
