@@ -409,6 +409,7 @@ Public Class bCustomerSecurityLine
                 ' GetRecordAll refuses to open a line for update unless Authorised is 0.
                 Authorised = 1
                 dr = dtMain.NewRow
+                dtMain.Rows.Add(dr)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Update Then
                 dtMain = DCustSecLine.GetRecord(CustNo, SecurityCrLineNo, "")
