@@ -233,15 +233,13 @@ Partial Public Class bCustomerDefaults
             ' lookup returns supplies the columns for NewRow, and rsMain must not be Nothing
             ' afterwards or NewRow throws.
             If UpdateMode = DataUpdateEnum.Insert Then
-                ' If this lookup finds a row, GetRecord also runs FillProperties, which replaces
-                ' the caller's property values with that row's values before FillRs copies them
-                ' into the table.
-                GetRecord(0, 0)
+                ' The lookup goes to the data layer directly, so a row it finds does not replace
+                ' the caller's property values.
+                rsMain = objdCustomerDefaults.GetRecord(0, 0, Nothing)
                 Dim dr As DataRow = rsMain.NewRow
-                ' The new row is appended after any rows the lookup returned. FillRs and
-                ' FillProperties touch only row 0, which is this new row only when the lookup came
-                ' back empty.
-                rsMain.Rows.Add(dr)
+                ' The new row goes before any rows the lookup returned, as FillRs and
+                ' FillProperties touch only row 0.
+                rsMain.Rows.InsertAt(dr, 0)
             End If
 
             ' Order matters: properties go into row 0 before the data layer sees the table, and

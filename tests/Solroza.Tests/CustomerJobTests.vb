@@ -96,6 +96,26 @@ Public Class CustomerJobTests
         db.Execute("DELETE FROM CustomerDefaultValues WHERE CustBaseType = " & baseType)
     End Sub
 
+    ' A field's default entered for a new template is stored with the values given, also where
+    ' template 0 holds a default of its own for field 0.
+    <Fact>
+    Public Sub ATemplatesFieldDefaultIsStoredWithItsOwnValuesWhereTemplateZeroHasOne()
+        Client.Run(AddressOf TemplateDefaultScenario)
+    End Sub
+
+    Private Shared Sub TemplateDefaultScenario()
+        Dim db As New Db
+        db.Execute("DELETE FROM CustomerDefaults WHERE TemplateID = 0 AND CustFieldCode = 0")
+        db.Execute("INSERT INTO CustomerDefaults (TemplateID, CustFieldCode, Visible, Required, Mandatary, DefaultValue) VALUES (0, 0, 0, 0, 0, 'NONE')")
+        Dim template As Short = CShort(db.Scalar("SELECT COALESCE(MAX(TemplateID), 90) + 1 FROM CustomerDefaults"))
+        Dim field As New bCustomerDefaults With {.TemplateID = template, .CustFieldCode = 4, .Visible = 1, .Mandatary = 1, .DefaultValue = "INDIA"}
+        Assert.True(field.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bCustomerDefaults
+        Assert.True(back.GetRecord(template, 4))
+        Assert.Equal({"1", "1", "INDIA"}, {CStr(back.Visible), CStr(back.Mandatary), back.DefaultValue})
+        db.Execute("DELETE FROM CustomerDefaults WHERE TemplateID IN (0, " & template & ")")
+    End Sub
+
     ' One signature object reads a customer with a photo, then one saved without: the second
     ' customer's photo stays empty, also after the object saves it.
     <Fact>
