@@ -438,12 +438,13 @@ Public Class bDailyAgent
                 End If
 
                 If objDT.Rows.Count <> 0 Then
-                    Return True
+                    ErrorStr = ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0431") & "|"
+                    Return False
                 End If
             End If
 
             If IsChkForCodeOnly = True Then
-                Exit Function
+                Return True
             End If
 
             If lclsDailyDepositTransaction.GetPendingEntriesOfComm(Code, BranchCode) IsNot Nothing Then

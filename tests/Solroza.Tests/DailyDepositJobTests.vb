@@ -61,6 +61,10 @@ Public Class DailyDepositJobTests
         End If
         Assert.True(agent.GetRecord(Br, AgentCode))
         Assert.Equal(1, CInt(agent.IsAuthorised))
+        ' A second agent entered under the same code is refused by the code's check.
+        Dim twin As New bDailyAgent With {.BranchCode = Br, .Code = AgentCode, .AgentName = "J17 AGENT TWO", .AccountCode = sb, .CollectionAccount = sb}
+        Assert.False(twin.IsValid())
+        Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0431") & "|", twin.ErrorStr)
 
         ' Two daily deposits of 50 a day, mapped to the agent and the mapping authorised.
         Dim dd1 As Double = OpenDailyDeposit(cust, "GOPAL RAO")
