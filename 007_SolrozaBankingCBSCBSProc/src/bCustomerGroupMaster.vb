@@ -438,11 +438,11 @@ Public Class bCustomerGroupMaster
          '--------------------------------------------------------------
          ' Check Changes between GroupLimit
          '--------------------------------------------------------------
-         If CType(GetShortValue(rsMain.Rows(0)("GroupLimit")), Decimal) <> GroupLimit Then
+         If CType(GetDecimalValue(rsMain.Rows(0)("GroupLimit")), Decimal) <> GroupLimit Then
             bDataChanged = True
-            ' The stored limit passes through GetShortValue before it is compared and logged.
+            ' The stored limit passes through GetDecimalValue before it is compared and logged.
             clsChangeHistory.AddChanges(9999, iBatchID, "CustomerGroupMaster", _
-                                          "GroupLimit", CType(GetShortValue(rsMain.Rows(0)("GroupLimit")), String), "Old GroupLimit : " & CType(GetShortValue(rsMain.Rows(0)("GroupLimit")), String), CType(GroupLimit, String), "New GroupLimit: " & CType(GroupLimit, String), code, 0, mworkingDate, CorrectedOpr, CorrectedOpr, 1, _
+                                          "GroupLimit", CType(GetDecimalValue(rsMain.Rows(0)("GroupLimit")), String), "Old GroupLimit : " & CType(GetDecimalValue(rsMain.Rows(0)("GroupLimit")), String), CType(GroupLimit, String), "New GroupLimit: " & CType(GroupLimit, String), code, 0, mworkingDate, CorrectedOpr, CorrectedOpr, 1, _
                                          CorrectedNode, System.DBNull.Value, code, 0, Nothing, Nothing)
          End If
 

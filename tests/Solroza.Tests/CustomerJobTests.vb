@@ -116,6 +116,29 @@ Public Class CustomerJobTests
         db.Execute("DELETE FROM CustomerDefaults WHERE TemplateID IN (0, " & template & ")")
     End Sub
 
+    ' A customer group's limit of lakhs with paise, saved again unchanged, logs no change; raised, it
+    ' logs the old limit as stored.
+    <Fact>
+    Public Sub AGroupsLimitSavedUnchangedLogsNoChangeAndRaisedLogsTheOldLimit()
+        Client.Run(AddressOf GroupLimitScenario)
+    End Sub
+
+    Private Shared Sub GroupLimitScenario()
+        Dim db As New Db
+        Dim grp As New bCustomerGroupMaster With {.Description = "J05 TRADERS", .GroupLimit = 150000.5D, .CorrectedOpr = 1}
+        Assert.True(grp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim code As Short = CShort(grp.code)
+        Dim logged As String = "SELECT COUNT(*) FROM ChangeHistory WHERE Acno = " & code & " AND OldDesc LIKE 'Old GroupLimit%'"
+        For Each limit As Decimal In {150000.5D, 200000D}
+            grp = New bCustomerGroupMaster With {.CorrectedOpr = 1}
+            Assert.True(grp.GetRecord(code))
+            grp.Description = "J05 TRADERS" : grp.GroupLimit = limit
+            Assert.True(grp.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Next
+        Assert.Equal(1, CInt(db.Scalar(logged)))
+        Assert.Equal(150000.5D, CDec(db.Scalar("SELECT OldValue FROM ChangeHistory WHERE Acno = " & code & " AND OldDesc LIKE 'Old GroupLimit%'")))
+    End Sub
+
     ' One signature object reads a customer with a photo, then one saved without: the second
     ' customer's photo stays empty, also after the object saves it.
     <Fact>
