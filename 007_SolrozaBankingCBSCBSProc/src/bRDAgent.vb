@@ -500,15 +500,16 @@ Public Class bRDAgent
                 If rsMain Is Nothing Then
                     Return True
                 Else
-                    If rsMain.Rows.Count = 0 Then
-                        Return True
+                    If rsMain.Rows.Count <> 0 Then
+                        Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessResource.CommonResource, "Msg0431") & "|"
+                        Return False
                     End If
                 End If
             End If
             If IsChkForCodeOnly = True Then
-                Exit Function
+                Return True
             End If
-            If objcls.GetPendingEntriesOfComm(Me.Code, Me.BranchCode).Rows.Count <> 0 Then
+            If objcls.GetPendingEntriesOfComm(Me.Code, Me.BranchCode) IsNot Nothing Then
             End If
 
             If objClsAccounts.GetRecord(AccountCode, Nothing, 0, 0, True, True) Then

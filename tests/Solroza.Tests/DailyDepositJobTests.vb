@@ -152,6 +152,27 @@ Public Class DailyDepositJobTests
         Assert.False(New bRDAgent().GetRecordByLoginId("J17RDAGENT74", ""))
     End Sub
 
+    ' RD agent 75 entered; a second RD agent under code 75 is refused by the code's check, and one under
+    ' a free code goes on to the account checks, which refuse it for want of a deposit account.
+    <Fact>
+    Public Sub AnRDAgentUnderACodeAlreadyTakenIsRefused()
+        Client.Run(AddressOf RDAgentCodeScenario)
+    End Sub
+
+    Private Shared Sub RDAgentCodeScenario()
+        OpenBranch()
+        If Not New bRDAgent().GetRecord(Br, 75) Then
+            Assert.True(New bRDAgent With {.BranchCode = Br, .Code = 75, .AgentName = "J17 RD AGENT 75", .EntryDate = WorkingDate,
+                .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim rdTwin As New bRDAgent With {.BranchCode = Br, .Code = 75, .AgentName = "J17 RD AGENT TWO"}
+        Assert.False(rdTwin.IsValid())
+        Assert.Equal(rdTwin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0431") & "|", rdTwin.ErrorStr)
+        rdTwin.Code = 9074
+        Assert.False(rdTwin.IsValid())
+        Assert.EndsWith(rdTwin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0405") & "|", rdTwin.ErrorStr)
+    End Sub
+
     <Fact>
     Public Sub APPFAccountKeepsItsMaster()
         Client.Run(AddressOf PPFScenario)
