@@ -102,7 +102,7 @@ Public Class bDisbursementColl
 		Try
 			objGeneral = New bDisbursementSchedule
 			rsGeneral = objGeneral.GetList(pAcNo)
-			FillCollection(CStr(rsGeneral.Rows.Count))
+			FillCollection(GetStrings(rsGeneral, "^", "|"))
 			objGeneral = Nothing
 			Exit Sub
 		Catch exc As Exception
@@ -130,14 +130,13 @@ Public Class bDisbursementColl
 			If strList = "" Then Exit Sub
 			'UPGRADE_WARNING: Couldn't resolve default property of object arrRows. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 			arrRows = Split(strList, "|")
-			' The loop stops one short of the last split element, so the list is expected to end
-			' with "|". For example, "r1|r2|" splits into three elements and only r1 and r2 are
-			' loaded.
-			For i = 0 To UBound(arrRows) - 1
+			' GetStrings leaves no "|" after the last record, so every element is a record.
+			For i = 0 To UBound(arrRows)
 				'UPGRADE_WARNING: Couldn't resolve default property of object arrRows(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 				arrCols = Split(arrRows(i), "^")
 				'UPGRADE_WARNING: Couldn't resolve default property of object arrCols(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
-				ret = Add(Val(arrCols(0)), Val(arrCols(1)), arrCols(2), Val(arrCols(3)), arrCols(4), Val(arrCols(5)), Val(arrCols(6)), Val(arrCols(7)), Val(arrCols(8)), Val(arrCols(9)), Val(arrCols(10)))
+				' A disbursement not yet paid has no actual date: it is passed as no date (saved as null).
+				ret = Add(Val(arrCols(0)), Val(arrCols(1)), arrCols(2), Val(arrCols(3)), IIf(arrCols(4) = "", Nothing, arrCols(4)), Val(arrCols(5)), Val(arrCols(6)), Val(arrCols(7)), Val(arrCols(8)), Val(arrCols(9)), Val(arrCols(10)))
 			Next 
 		Catch exc As Exception
 			Throw LANVOVEXError(exc, "FillCollection", g_modName)

@@ -78,6 +78,11 @@ Public Class LoanJobTests
             .DisbAmount = 100000D, .Operator_Renamed = 1, .Authorised = 1}
         Assert.True(disb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(100000D, CDec(disb.GetList(loan).Rows(0)("DisbAmount")))
+        ' The account's schedule read into its list (bDisbursementColl) holds that one disbursement.
+        Dim disbList As New bDisbursementColl
+        disbList.GetRecords(loan)
+        Assert.Equal(1S, disbList.Count)
+        Assert.Equal(100000D, disbList.Item(1).DisbAmount)
 
         ' A bank sharing the loan is entered from a fresh screen, then loaded and its share edited: the
         ' loan has that one member bank, with the edited share.
