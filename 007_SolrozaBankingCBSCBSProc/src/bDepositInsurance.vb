@@ -346,19 +346,18 @@ Public Class bDepositInsurance
                 blnCstSecurityLine1 = CBool(IsNewCustSecLine)
             End If
             ' The load comes before NewRow so that rsMain has the data layer's columns, which
-            ' NewRow copies. If a row is found, FillProperties also runs and replaces the property
-            ' values.
+            ' NewRow copies. The properties are left as the caller set them.
             If UpdateMode = DataUpdateEnum.Insert Then
                 If IsNothing(blnCstSecurityLine) Then
-                    GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, Nothing, Nothing, IsforDeposit)
+                    rsMain = rsInsuranceMaster.GetRecord(Acno, LimitNumber, SecuritySrNo, IsDummy, Nothing, Nothing, Nothing, IsforDeposit)
                 Else
                     ' The customer path passes 0 for limit and serial and does not give the
                     ' new-line flag.
-                    GetRecord(CustNo, CShort(0), CShort(0), IsDummy, blnCstSecurityLine, Nothing, IsforDeposit)
+                    rsMain = rsInsuranceMaster.GetRecord(CustNo, CShort(0), CShort(0), IsDummy, blnCstSecurityLine, False, Nothing, IsforDeposit)
                 End If
-                ' The new row is added to the table. FillRs still writes to Rows(0).
+                ' The new row is put first, because FillRs writes to Rows(0).
                 dr = rsMain.NewRow()
-                rsMain.Rows.Add(dr)
+                rsMain.Rows.InsertAt(dr, 0)
             Else
                 ' In update mode the row is loaded again from the data layer instead of reusing
                 ' rsMain. The customer path here passes SecurityCode where the account path passes

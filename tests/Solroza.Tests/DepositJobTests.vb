@@ -108,6 +108,26 @@ Public Class DepositJobTests
     End Sub
 
     <Fact>
+    Public Sub ADepositsSecondInsuranceCoverIsStoredBesideTheFirst()
+        Client.Run(AddressOf InsuranceScenario)
+    End Sub
+
+    ' Two insurance covers of an FD account's deposit 1 (securities 1 and 2, serial 1) entered one after
+    ' the other (bDepositInsurance): both are stored, each with its own policy and amount.
+    Private Shared Sub InsuranceScenario()
+        Dim fd As Double = OpenAccountAt(1001, "LATA RAO", 20, NewCustomer(1001, "LATA RAO", "MS"), Checker(), True)
+        For Each sec As Short In {1S, 2S}
+            Dim cover As New bDepositInsurance With {.BranchCode = 1001, .Acno = fd, .LimitNumber = 1, .SecurityCode = sec, .SecuritySrNo = 1,
+                .PolicyNo = "J16 POLICY " & sec, .InsuranceAmount = 10000D * sec, .InsuranceDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
+                .CreatedOn = WorkingDate, .Flag = 9, .Operator_Renamed = 1}
+            Assert.True(cover.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, Nothing, Nothing, True))
+        Next
+        Dim covers As DataTable = New Db().Table("select PolicyNo, InsuranceAmount from InsuranceMaster where Acno = " & fd & " order by SecurityCode")
+        Assert.Equal({"J16 POLICY 1", "J16 POLICY 2"}, {CStr(covers.Rows(0)("PolicyNo")), CStr(covers.Rows(1)("PolicyNo"))})
+        Assert.Equal(20000D, CDec(covers.Rows(1)("InsuranceAmount")))
+    End Sub
+
+    <Fact>
     Public Sub AMaturedFDIsRenewedAtThePatternsRate()
         Client.Run(AddressOf RenewalScenario)
     End Sub
