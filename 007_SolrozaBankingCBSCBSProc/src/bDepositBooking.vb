@@ -8,8 +8,8 @@ Imports Solroza.Banking.CBS.Utils
 Partial Public Class bDepositBooking
     Inherits BusinessCommon
     ''' <summary>
-    ''' Partial data holder for one term deposit. Every property except EnticipatedTDS stores
-    ''' exactly what it is given and returns it unchanged. None of them checks range, Nothing or
+    ''' Partial data holder for one term deposit. Every property stores exactly what it is given
+    ''' and returns it unchanged. None of them checks range, Nothing or
     ''' consistency with the other fields, so any such check has to happen before assignment.
     ''' Keep this constant equal to the namespace plus the class name if either is renamed.
     ''' </summary>
@@ -176,11 +176,7 @@ Partial Public Class bDepositBooking
     Private mvarMaturityCrAcNo As Double 'local copy
     Private mvarTDSFromAcNo As Double 'local copy
     Private mvarEnticipatedInterest As Decimal 'local copy
-    ''' <summary>
-    ''' Byte, although the property that exposes it is Decimal. See EnticipatedTDS for the
-    ''' rounding and the 0 to 255 range this imposes on callers.
-    ''' </summary>
-    Private mvarEnticipatedTDS As Byte
+    Private mvarEnticipatedTDS As Decimal
     Private mvarRenewInstruction As Short
     Private mvarRenewalPeriodDays As Short
     Private mvarRenewalPeriodMonth As Short
@@ -1174,19 +1170,12 @@ Partial Public Class bDepositBooking
         End Set
     End Property
 
-    ''' <summary>
-    ''' The value is kept in a Byte, so the setter goes through CByte. A fraction is rounded to
-    ''' the nearest whole number, with ties going to the even one: 2.5 reads back as 2 and 3.5
-    ''' as 4. Any value below 0 or above 255 raises OverflowException before the field changes.
-    ''' The getter widens the Byte back to Decimal, so only whole numbers from 0 to 255 ever
-    ''' come out of this property.
-    ''' </summary>
     Public Property EnticipatedTDS() As Decimal
         Get
             Return mvarEnticipatedTDS
         End Get
         Set(ByVal value As Decimal)
-            mvarEnticipatedTDS = CByte(value)
+            mvarEnticipatedTDS = value
         End Set
     End Property
 

@@ -56,7 +56,7 @@ CREATE TABLE DepositBooking (
   FDRprinted smallint, FDRinCostody smallint, Lien smallint, LienReference smallint, InterestPayment smallint,
   ReceiptPrintCnt smallint, LastPrintDate datetime, IsFwdChqIssued tinyint, InterestCreditToAccount numeric(18,2),
   MaturityCrAcNo numeric(18,0), TDSFromAcNo numeric(18,0), RenewInstruction smallint, RenewalPeriodDays smallint,
-  RenewalPeriodMonth smallint, RenewWithInterest smallint, EnticipatedInterest money, EnticipatedTDS tinyint,
+  RenewalPeriodMonth smallint, RenewWithInterest smallint, EnticipatedInterest money, EnticipatedTDS money,
   ReceiptInCustody tinyint, CustodyDate datetime, CustodyRemarks varchar(100), CustodyOperator smallint,
   CustodySupervisor smallint, IsCustodyAuthorised tinyint, CustodyRevokeDate datetime,
   CustodyRevokeOperator smallint, CustodyRevokeSupervisor smallint, IsCustodyRevokeAuthorised tinyint,

@@ -321,6 +321,16 @@ Public Class ReturnsJobTests
     End Sub
 
     <Fact>
+    Public Sub ADepositBookedFromSalaryKeepsItsAnticipatedTdsInRupeesAndPaise()
+        Client.Run(AddressOf BookingScenario)
+    End Sub
+
+    Private Shared Sub BookingScenario()
+        Dim booking As New bDepositBooking With {.EnticipatedInterest = 7500D, .EnticipatedTDS = 750.25D}
+        Assert.Equal(750.25D, booking.EnticipatedTDS)
+    End Sub
+
+    <Fact>
     Public Sub AnSbAccountGetsAPassbookAHeadItsStatementOfThreeCreditsAndAReprintIsLogged()
         Client.Run(AddressOf StatementScenario)
     End Sub
