@@ -116,7 +116,7 @@ Partial Public Class bDepositMaster : Inherits BusinessCommon : Implements IDisp
         Dim RenwDays As Int16
         Dim RenwMonths As Int16
         Dim RenwmWd As Int16
-        Dim TDSRate As Byte
+        Dim TDSRate As Decimal
         Dim entInt As Decimal
         Dim CustCustody As Byte
         Dim dtCustodtDate As Object
@@ -295,8 +295,6 @@ Partial Public Class bDepositMaster : Inherits BusinessCommon : Implements IDisp
                 RenwDays = IIf(IsDBNull(.Rows(0).Item("RenewalPeriodDays")), 0, .Rows(0).Item("RenewalPeriodDays"))
                 RenwMonths = IIf(IsDBNull(.Rows(0).Item("RenewalPeriodMonth")), 0, .Rows(0).Item("RenewalPeriodMonth"))
                 RenwmWd = IIf(IsDBNull(.Rows(0).Item("RenewWithInterest")), 0, .Rows(0).Item("RenewWithInterest"))
-                ' TDSRate is a Byte, so a stored EnticipatedTDS above 255 or below 0 fails the
-                ' conversion and aborts the method.
                 TDSRate = IIf(IsDBNull(.Rows(0).Item("EnticipatedTDS")), 0, .Rows(0).Item("EnticipatedTDS"))
                 entInt = IIf(IsDBNull(.Rows(0).Item("EnticipatedInterest")), 0, .Rows(0).Item("EnticipatedInterest"))
                 ' ReceiptInCustody is a Byte, so a stored value outside 0 to 255 fails the

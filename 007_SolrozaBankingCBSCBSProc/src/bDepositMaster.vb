@@ -157,7 +157,7 @@ Partial Public Class bDepositMaster
     Private mvarRenewalPeriodMonth As Short
     Private mvarRenewWithInterest As Short
     Private mvarEnticipatedInterest As Decimal
-    Private mvarEnticipatedTDS As Byte
+    Private mvarEnticipatedTDS As Decimal
     Private mvarAcName As String
     Private mvarReceiptInCustody As Byte ' to avoid conflict in custody concept start
     Private mvarCustodyDate As Object
@@ -1117,16 +1117,8 @@ Partial Public Class bDepositMaster
         End Set
     End Property
 
-    ''' <summary>
-    ''' The property is Decimal but the field behind it is a Byte. With Option Strict Off, every set
-    ''' narrows the value. Fractions round to the nearest whole number, with halves going to the
-    ''' even one (2.5 becomes 2, 3.5 becomes 4). Anything below 0 or above 255 raises an
-    ''' OverflowException.
-    ''' </summary>
     Public Property EnticipatedTDS() As Decimal
         Get
-            ' Reads are widened back from the Byte field, so a value set as 12.75 comes back as
-            ' 13.
             EnticipatedTDS = mvarEnticipatedTDS
         End Get
         Set(ByVal Value As Decimal)

@@ -71,7 +71,7 @@ Public Class DepositJobTests
     End Sub
 
     ' Two deposits of one customer on FD accounts (type 20), each with the pattern's rate and the
-    ' maturity the code computes (simple interest), saved as the FD opening voucher saves them
+    ' maturity the code computes (simple interest) and an anticipated TDS of 312.50, saved as the FD opening voucher saves them
     ' (Accounts.DepositMaster.InsertUpdateRecord) and read back; an interest payment is refused while
     ' the receipt is in custody.
     Private Shared Sub OpeningScenario()
@@ -85,7 +85,7 @@ Public Class DepositJobTests
                 .BranchCode = 1001 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
                 .PeriodMonth = d.Months : .InterestPattern = Pattern : .Status = EnumClass.AccountStatusEnum.OpenAccount
                 .InterestRate = CDec(dm.FindRate(Pattern, WorkingDate, d.Amount, d.Months, 0))
-                .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2
+                .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2 : .EnticipatedTDS = 312.5D
                 .MaturityAmount = .GetMaturity(EnumClass.TDNatureEnum.FixedDeposit, 20, d.Amount, d.Months, 0, WorkingDate,
                     CDate(.MaturityDate), .InterestRate, 2, 0, False, 0D, "INR")
             End With
@@ -99,6 +99,7 @@ Public Class DepositJobTests
             Assert.Equal(d.Rate, back.InterestRate)
             Assert.Equal(d.Maturity, back.MaturityAmount)
             Assert.Equal(WorkingDate.AddMonths(d.Months), CDate(back.MaturityDate))
+            Assert.Equal(312.5D, back.EnticipatedTDS)
             ' Its interest may be paid, but not while the receipt is held in custody.
             Assert.True(back.IsValidForInterestPayment(0), back.ErrorStr)
             back.ReceiptInCustody = 1
