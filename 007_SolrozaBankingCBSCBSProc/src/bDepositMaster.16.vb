@@ -164,7 +164,7 @@ Partial Public Class bDepositMaster
             'get the Branch Details for grade
             objbBranch.GetRecord(pBranchCode)
 
-            If objbDailyAgent.GetRecord(pBranchCode, Me.Agent, GetRecordConditionEnum.ForEqual, _
+            If objbDailyAgent.GetRecord(pBranchCode, pFromAgent, GetRecordConditionEnum.ForEqual, _
                                         GetRecordReasonEnum.GetRecord) = True Then
                 Accode = objbDailyAgent.AccountCode
                 strSubPattern = objbDailyAgent.CommSubPatternNo
