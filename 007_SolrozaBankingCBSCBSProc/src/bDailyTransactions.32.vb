@@ -393,9 +393,7 @@ Partial Public Class bDailyTransactions
                 .MaturityCrAcNo = myAccount.DepositMaster.MaturityCrAcNo
                 .TDSFromAcNo = myAccount.DepositMaster.TDSFromAcNo
                 .EnticipatedInterest = myAccount.DepositMaster.EnticipatedInterest
-                ' Convert.ToInt16 rounds to the nearest whole number and throws OverflowException
-                ' outside -32768 to 32767.
-                .EnticipatedTDS = Convert.ToInt16(myAccount.DepositMaster.EnticipatedTDS)
+                .EnticipatedTDS = myAccount.DepositMaster.EnticipatedTDS
                 .RenewInstruction = myAccount.DepositMaster.RenewInstruction
                 .RenewalPeriodDays = myAccount.DepositMaster.RenewalPeriodDays
                 .RenewalPeriodMonth = myAccount.DepositMaster.RenewalPeriodMonth

@@ -105,7 +105,7 @@ Public Class bDepositTransactions
     Private mvarMaturityCrAcNo As Double             'local copy
     Private mvarTDSFromAcNo As Double              'local copy
     Private mvarEnticipatedInterest As Decimal              'local copy
-    Private mvarEnticipatedTDS As Short             'local copy
+    Private mvarEnticipatedTDS As Decimal           'local copy
     Private mvarRenewInstruction As Short              'local copy
     Private mvarRenewalPeriodDays As Short              'local copy
     Private mvarRenewalPeriodMonth As Short              'local copy
@@ -1068,11 +1068,11 @@ Public Class bDepositTransactions
     End Property
 
 
-    Public Property EnticipatedTDS() As Short
+    Public Property EnticipatedTDS() As Decimal
         Get
             EnticipatedTDS = mvarEnticipatedTDS
         End Get
-        Set(ByVal vData As Short)
+        Set(ByVal vData As Decimal)
             mvarEnticipatedTDS = vData
         End Set
     End Property

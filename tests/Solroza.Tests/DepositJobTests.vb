@@ -72,8 +72,8 @@ Public Class DepositJobTests
 
     ' Two deposits of one customer on FD accounts (type 20), each with the pattern's rate and the
     ' maturity the code computes (simple interest) and an anticipated TDS of 312.50, saved as the FD opening voucher saves them
-    ' (Accounts.DepositMaster.InsertUpdateRecord) and read back; an interest payment is refused while
-    ' the receipt is in custody.
+    ' (Accounts.DepositMaster.InsertUpdateRecord), read back and kept as they stand before an interest voucher
+    ' (bDepositTransactions); an interest payment is refused while the receipt is in custody.
     Private Shared Sub OpeningScenario()
         EnterRatePattern()
         Dim cust As Integer = NewCustomer(1001, "USHA MENON", "MS")
@@ -100,6 +100,14 @@ Public Class DepositJobTests
             Assert.Equal(d.Maturity, back.MaturityAmount)
             Assert.Equal(WorkingDate.AddMonths(d.Months), CDate(back.MaturityDate))
             Assert.Equal(312.5D, back.EnticipatedTDS)
+            ' Its values kept as they stand before an interest or TDS voucher (bDepositTransactions) keep the anticipated TDS.
+            Dim kept As New bDepositTransactions With {.BranchCode = 1001, .TrnDate = WorkingDate, .TDBatchNumber = 1, .Acno = fd, .DepositNumber = 1,
+                .DepositAmount = back.DepositAmount, .DepositDate = back.DepositDate, .PartWithdrawalDate = back.PartWithdrawalDate, .ProvisionDate = back.ProvisionDate,
+                .ProvisionDueDate = back.ProvisionDueDate, .InterestPaidDate = back.InterestPaidDate, .MaturityDate = back.MaturityDate, .EnticipatedTDS = back.EnticipatedTDS}
+            Assert.True(kept.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            kept = New bDepositTransactions
+            Assert.True(kept.GetRecordByDepAcNo(1001, WorkingDate, 1, fd, 1))
+            Assert.Equal(312.5D, kept.EnticipatedTDS)
             ' Its interest may be paid, but not while the receipt is held in custody.
             Assert.True(back.IsValidForInterestPayment(0), back.ErrorStr)
             back.ReceiptInCustody = 1
