@@ -22,7 +22,7 @@ Public Class bDailyDepositTransaction
     Private mvarAcno As Double 'local copy
     Private mvarSerialNumber As Short 'local copy
     Private mvarAgentCode As Integer 'local copy
-    Private mvarEntryDate As Date 'local copy
+    Private mvarEntryDate As Object 'local copy
     Private mvarTransactionAmount As Decimal 'local copy
     Private mvarTransactionDate As Object 'local copy
     Private mvarStatus As Short 'local copy
@@ -295,8 +295,8 @@ Public Class bDailyDepositTransaction
     End Function
 
     ''' <summary>
-    ''' FillRs writes into the first row of rsMain, so a row must already be loaded by GetRecord
-    ''' before this call.
+    ''' FillRs writes into the first row of rsMain, so an update needs a row loaded by GetRecord
+    ''' before this call. An insert writes a new row under the next Auto number.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Dim lobjAccess As dDailyDepositTransaction
@@ -313,7 +313,11 @@ Public Class bDailyDepositTransaction
             End If
 
             If UpdateMode = DataUpdateEnum.Insert Then
+                rsMain = lobjAccess.GetRecord(0, "", Nothing)
                 drNew = rsMain.NewRow()
+                mvarAuto = lobjAccess.GetNextAutoNo("DailyDepositTransaction")
+                drNew("Auto") = mvarAuto
+                rsMain.Rows.Add(drNew)
             End If
 
 

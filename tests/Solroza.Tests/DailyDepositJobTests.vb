@@ -42,6 +42,10 @@ Public Class DailyDepositJobTests
         Assert.True(scheme.GetRecordByAccountType(30, EnumClass.GetRecordConditionEnum.All_Records))
         Assert.Equal(CommissionHead, scheme.PLCommissionAc)
         Assert.Equal(Checker(), scheme.Supervisor)
+        ' Passed, the scheme is authorised, listed as such, and cannot be passed again.
+        Assert.Equal(CByte(EnumClass.AuthorisedEnum.Authorised), scheme.Status)
+        Assert.Single(scheme.GetList().Select("PLCommissionAc = " & CommissionHead))
+        Assert.False(New bDailyDepositControl().PassReject(EnumClass.TransactionPassRejectEnum.Pass, CShort(Checker())))
 
         ' An agent without a name is refused by the code's check; then entered and passed by the checker.
         Dim agent As New bDailyAgent With {.BranchCode = Br, .Code = 9071, .AccountCode = sb, .CollectionAccount = sb}
@@ -57,6 +61,10 @@ Public Class DailyDepositJobTests
         End If
         Assert.True(agent.GetRecord(Br, AgentCode))
         Assert.Equal(1, CInt(agent.IsAuthorised))
+        ' A second agent entered under the same code is refused by the code's check.
+        Dim twin As New bDailyAgent With {.BranchCode = Br, .Code = AgentCode, .AgentName = "J17 AGENT TWO", .AccountCode = sb, .CollectionAccount = sb}
+        Assert.False(twin.IsValid())
+        Assert.Equal(twin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0431") & "|", twin.ErrorStr)
 
         ' Two daily deposits of 50 a day, mapped to the agent and the mapping authorised.
         Dim dd1 As Double = OpenDailyDeposit(cust, "GOPAL RAO")
@@ -102,6 +110,21 @@ Public Class DailyDepositJobTests
         Assert.True(dm.GetRecord(dd2, 1))
         Assert.Equal(70D, dm.DepositAmount)
         Assert.Equal(1S, dm.PaidInstallment)
+
+        ' A collection row saved without its import date loads, the date left empty.
+        Call New Db().Execute("delete from DailyDepositTransaction where Auto = 32001")
+        Call New Db().Execute("insert into DailyDepositTransaction (Auto, TransactionAmount, Status) values (32001, 10, 9)")
+        trn = New bDailyDepositTransaction
+        Assert.True(trn.GetRecord(32001S))
+        Assert.True(IsDBNull(trn.EntryDate))
+
+        ' One collection row saved through its properties is stored under a number of its own.
+        Dim one As New bDailyDepositTransaction With {.BranchCode = Br, .Acno = dd1, .SerialNumber = 1, .TransactionAmount = 5D, .Status = 9, .Operator_Renamed = 1}
+        Assert.True(one.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        trn = New bDailyDepositTransaction
+        Assert.True(trn.GetRecord(CShort(one.Auto_Renamed)))
+        Assert.Equal(dd1, trn.Acno)
+        Assert.Equal(5D, trn.TransactionAmount)
     End Sub
 
     <Fact>
@@ -127,6 +150,27 @@ Public Class DailyDepositJobTests
         Assert.False(New bDailyAgent().GetRecordByLoginId("J17AGENT73", ""))
         Assert.True(New bDailyAgent().GetRecordByLoginId("J17AGENT73", "Agent@73"))
         Assert.False(New bRDAgent().GetRecordByLoginId("J17RDAGENT74", ""))
+    End Sub
+
+    ' RD agent 75 entered; a second RD agent under code 75 is refused by the code's check, and one under
+    ' a free code goes on to the account checks, which refuse it for want of a deposit account.
+    <Fact>
+    Public Sub AnRDAgentUnderACodeAlreadyTakenIsRefused()
+        Client.Run(AddressOf RDAgentCodeScenario)
+    End Sub
+
+    Private Shared Sub RDAgentCodeScenario()
+        OpenBranch()
+        If Not New bRDAgent().GetRecord(Br, 75) Then
+            Assert.True(New bRDAgent With {.BranchCode = Br, .Code = 75, .AgentName = "J17 RD AGENT 75", .EntryDate = WorkingDate,
+                .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        End If
+        Dim rdTwin As New bRDAgent With {.BranchCode = Br, .Code = 75, .AgentName = "J17 RD AGENT TWO"}
+        Assert.False(rdTwin.IsValid())
+        Assert.Equal(rdTwin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0431") & "|", rdTwin.ErrorStr)
+        rdTwin.Code = 9074
+        Assert.False(rdTwin.IsValid())
+        Assert.EndsWith(rdTwin.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0405") & "|", rdTwin.ErrorStr)
     End Sub
 
     <Fact>

@@ -71,9 +71,9 @@ Public Class DepositJobTests
     End Sub
 
     ' Two deposits of one customer on FD accounts (type 20), each with the pattern's rate and the
-    ' maturity the code computes (simple interest), saved as the FD opening voucher saves them
-    ' (Accounts.DepositMaster.InsertUpdateRecord) and read back; an interest payment is refused while
-    ' the receipt is in custody.
+    ' maturity the code computes (simple interest) and an anticipated TDS of 312.50, saved as the FD opening voucher saves them
+    ' (Accounts.DepositMaster.InsertUpdateRecord), read back and kept as they stand before an interest voucher
+    ' (bDepositTransactions); an interest payment is refused while the receipt is in custody.
     Private Shared Sub OpeningScenario()
         EnterRatePattern()
         Dim cust As Integer = NewCustomer(1001, "USHA MENON", "MS")
@@ -85,7 +85,7 @@ Public Class DepositJobTests
                 .BranchCode = 1001 : .Acno = fd : .DepositAmount = d.Amount : .DepositDate = WorkingDate : .DateOfDeposit = WorkingDate
                 .PeriodMonth = d.Months : .InterestPattern = Pattern : .Status = EnumClass.AccountStatusEnum.OpenAccount
                 .InterestRate = CDec(dm.FindRate(Pattern, WorkingDate, d.Amount, d.Months, 0))
-                .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2
+                .MaturityDate = WorkingDate.AddMonths(d.Months) : .InterestIndicator = 2 : .EnticipatedTDS = 312.5D
                 .MaturityAmount = .GetMaturity(EnumClass.TDNatureEnum.FixedDeposit, 20, d.Amount, d.Months, 0, WorkingDate,
                     CDate(.MaturityDate), .InterestRate, 2, 0, False, 0D, "INR")
             End With
@@ -99,12 +99,41 @@ Public Class DepositJobTests
             Assert.Equal(d.Rate, back.InterestRate)
             Assert.Equal(d.Maturity, back.MaturityAmount)
             Assert.Equal(WorkingDate.AddMonths(d.Months), CDate(back.MaturityDate))
+            Assert.Equal(312.5D, back.EnticipatedTDS)
+            ' Its values kept as they stand before an interest or TDS voucher (bDepositTransactions) keep the anticipated TDS.
+            Dim kept As New bDepositTransactions With {.BranchCode = 1001, .TrnDate = WorkingDate, .TDBatchNumber = 1, .Acno = fd, .DepositNumber = 1,
+                .DepositAmount = back.DepositAmount, .DepositDate = back.DepositDate, .PartWithdrawalDate = back.PartWithdrawalDate, .ProvisionDate = back.ProvisionDate,
+                .ProvisionDueDate = back.ProvisionDueDate, .InterestPaidDate = back.InterestPaidDate, .MaturityDate = back.MaturityDate, .EnticipatedTDS = back.EnticipatedTDS}
+            Assert.True(kept.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+            kept = New bDepositTransactions
+            Assert.True(kept.GetRecordByDepAcNo(1001, WorkingDate, 1, fd, 1))
+            Assert.Equal(312.5D, kept.EnticipatedTDS)
             ' Its interest may be paid, but not while the receipt is held in custody.
             Assert.True(back.IsValidForInterestPayment(0), back.ErrorStr)
             back.ReceiptInCustody = 1
             Assert.False(back.IsValidForInterestPayment(0))
             Assert.Equal(back.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0526") & "|", back.ErrorStr)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ADepositsSecondInsuranceCoverIsStoredBesideTheFirst()
+        Client.Run(AddressOf InsuranceScenario)
+    End Sub
+
+    ' Two insurance covers of an FD account's deposit 1 (securities 1 and 2, serial 1) entered one after
+    ' the other (bDepositInsurance): both are stored, each with its own policy and amount.
+    Private Shared Sub InsuranceScenario()
+        Dim fd As Double = OpenAccountAt(1001, "LATA RAO", 20, NewCustomer(1001, "LATA RAO", "MS"), Checker(), True)
+        For Each sec As Short In {1S, 2S}
+            Dim cover As New bDepositInsurance With {.BranchCode = 1001, .Acno = fd, .LimitNumber = 1, .SecurityCode = sec, .SecuritySrNo = 1,
+                .PolicyNo = "J16 POLICY " & sec, .InsuranceAmount = 10000D * sec, .InsuranceDate = WorkingDate, .RenewalDate = WorkingDate.AddYears(1),
+                .CreatedOn = WorkingDate, .Flag = 9, .Operator_Renamed = 1}
+            Assert.True(cover.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert, False, Nothing, Nothing, True))
+        Next
+        Dim covers As DataTable = New Db().Table("select PolicyNo, InsuranceAmount from InsuranceMaster where Acno = " & fd & " order by SecurityCode")
+        Assert.Equal({"J16 POLICY 1", "J16 POLICY 2"}, {CStr(covers.Rows(0)("PolicyNo")), CStr(covers.Rows(1)("PolicyNo"))})
+        Assert.Equal(20000D, CDec(covers.Rows(1)("InsuranceAmount")))
     End Sub
 
     <Fact>
@@ -201,6 +230,19 @@ Public Class DepositJobTests
             .IntDate = WorkingDate, .WorkingDate = WorkingDate, .Operator_Renamed = 1}.CalculateInt())
         Assert.True(New bFDInteresEVBEFEN With {.IsForProvision = True, .FromAcType = 20, .ToAcType = 20, .FromBranchCode = Empty, .ToBranchCode = Empty,
             .IntDate = WorkingDate, .WorkingDate = WorkingDate, .Operator_Renamed = 1}.CalculateInt())
+    End Sub
+
+    <Fact>
+    Public Sub ACumulativeDepositsInterestIsItsCompoundedBalanceLessThePrincipal()
+        Client.Run(AddressOf CumulativeInterestScenario)
+    End Sub
+
+    ' 100000 on FD type 20 at 8% compounded quarterly for 12 months and no days: 100000 * 1.02^4 - 100000
+    ' = 8243.22 (at a branch with no type parameters, so to the paisa).
+    Private Shared Sub CumulativeInterestScenario()
+        Dim from As Date = #4/1/2026#
+        Assert.Equal(8243.22D, New bFDInteresEVBEFEN().GetInterestNonCumm(EnumClass.TDNatureEnum.FixedDeposit, 20, 100000D, 12, 0, from,
+            from.AddMonths(12), 8D, 1, 2, False, 0D, branchcode:=9998))
     End Sub
 
     ' At the deposit branch (DailyDepositJobTests.Br): an SB account funded with 20000 from a GL head by

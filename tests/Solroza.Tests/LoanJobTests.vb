@@ -78,6 +78,11 @@ Public Class LoanJobTests
             .DisbAmount = 100000D, .Operator_Renamed = 1, .Authorised = 1}
         Assert.True(disb.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(100000D, CDec(disb.GetList(loan).Rows(0)("DisbAmount")))
+        ' The account's schedule read into its list (bDisbursementColl) holds that one disbursement.
+        Dim disbList As New bDisbursementColl
+        disbList.GetRecords(loan)
+        Assert.Equal(1S, disbList.Count)
+        Assert.Equal(100000D, disbList.Item(1).DisbAmount)
 
         ' A bank sharing the loan is entered from a fresh screen, then loaded and its share edited: the
         ' loan has that one member bank, with the edited share.
@@ -112,6 +117,14 @@ Public Class LoanJobTests
         Assert.True(lmt.IsValid(), lmt.ErrorStr)
         Assert.True(lmt.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.True(New bLimitAccount With {.AuthorisationNode = 3}.Pass(EnumClass.AuthoIDEnum.Limit_Acc, Br, loan, 1S, 2))
+        ' The schedule as a screen holds it is checked against that limit: 100000 is within it, and
+        ' a further 50000 is not.
+        Dim sched As New bDisbursementSchedule With {.Acno = loan}
+        sched.Disbursement.Add(CLng(loan), 1, WorkingDate, 100000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
+        Assert.True(sched.IsValid(), sched.ErrorStr)
+        sched.Disbursement.Add(CLng(loan), 2, WorkingDate.AddDays(30), 50000D, WorkingDate, 0D, 1, 0, 1, 0, Br)
+        Assert.False(sched.IsValid())
+        Assert.Equal(sched.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0581"), sched.ErrorStr)
 
         ' The scheduled 100000 is paid out to the SB account by the disbursement voucher (mode 2,
         ' transfer): Dr loan / Cr SB, the loan leg passed by the supervisor.
@@ -127,6 +140,10 @@ Public Class LoanJobTests
         Assert.Equal(100000D, CDec(paidOut("ActualAmount")))
         Assert.Equal(WorkingDate, CDate(paidOut("ActualDate")))
         Assert.True(disb.GenerateDisbVoucher(WorkingDate, CLng(loan), CLng(sb), 2, 1, 1, 3, Br, "", "", 0D, "", "", 0D, ""), disb.ErrorStr)
+        Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
+        ' A reversal of 500 of the paid-out principal against a repayment not on file for the date posts
+        ' nothing and is not reported done.
+        Assert.False(New bDailyTransactions().MarkLoanPrincipleReversal(Br, loan, sb, 999999, WorkingDate, 500D, 1, 3))
         Assert.Equal(100000D, New dDailytransactions().GetTodaysDebit(CLng(loan)))
 
         ' The first EMI is repaid on its due date and marked on the schedule; the dues are read back.
@@ -213,6 +230,30 @@ Public Class LoanJobTests
         Dim before As Integer = Rows("select auto from dailytransactions where acno in (1001050000001, 1001010000001)").Rows.Count
         Assert.False(rev.MarkLoanInstallmentReversal(1001, 1001050000001, 1001010000001, 999999, WorkingDate, 500D, 1, 3))
         Assert.Equal(before, Rows("select auto from dailytransactions where acno in (1001050000001, 1001010000001)").Rows.Count)
+    End Sub
+
+    ' An instalment of a guarantee's repayment schedule, entered on a fresh object, is stored and read back.
+    <Fact>
+    Public Sub AGuaranteeRepaymentInstalmentEnteredOnAFreshObjectIsStored()
+        Client.Run(AddressOf RepaymentInstalmentScenario)
+    End Sub
+
+    Private Shared Sub RepaymentInstalmentScenario()
+        Dim inst As New bDPGRepaymentSchd With {.Acno = 1001050000001, .GuaranteeNo = 7, .InstallmentNo = 1,
+            .InstallmentAmount = 2500.5D, .InstallmentDueDate = WorkingDate.AddMonths(1), .InstallmentPaidDate = DBNull.Value}
+        Assert.True(inst.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bDPGRepaymentSchd
+        Assert.True(back.GetRecord(CInt(Rows("select max(Auto) from DPGRepaymentSchd").Rows(0)(0))))
+        Assert.Equal({"7", "1", "2500.50"}, {CStr(back.GuaranteeNo), CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
+
+        ' The next instalment entered on the same object is stored beside the first, which keeps its values.
+        Dim first As Integer = back.Auto_Renamed
+        inst.InstallmentNo = 2 : inst.InstallmentAmount = 3000D
+        Assert.True(inst.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(back.GetRecord(first))
+        Assert.Equal({"1", "2500.50"}, {CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
+        Assert.True(back.GetRecord(first + 1))
+        Assert.Equal({"7", "2", "3000.00"}, {CStr(back.GuaranteeNo), CStr(back.InstallmentNo), back.InstallmentAmount.ToString("0.00")})
     End Sub
 
     ' Passed by a second user at passing level 9 (the maker is admin), entered once and re-used; the

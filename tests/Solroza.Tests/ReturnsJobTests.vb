@@ -321,6 +321,16 @@ Public Class ReturnsJobTests
     End Sub
 
     <Fact>
+    Public Sub ADepositBookedFromSalaryKeepsItsAnticipatedTdsInRupeesAndPaise()
+        Client.Run(AddressOf BookingScenario)
+    End Sub
+
+    Private Shared Sub BookingScenario()
+        Dim booking As New bDepositBooking With {.EnticipatedInterest = 7500D, .EnticipatedTDS = 750.25D}
+        Assert.Equal(750.25D, booking.EnticipatedTDS)
+    End Sub
+
+    <Fact>
     Public Sub AnSbAccountGetsAPassbookAHeadItsStatementOfThreeCreditsAndAReprintIsLogged()
         Client.Run(AddressOf StatementScenario)
     End Sub
@@ -490,6 +500,31 @@ Public Class ReturnsJobTests
     End Sub
 
     Private Const SalaryHead As Double = 9999001003601
+
+    ' Two staff of an organisation entered one after the other from the same screen: both are stored
+    ' as entered.
+    <Fact>
+    Public Sub ASecondEmployeeEnteredFromTheSameScreenIsStoredBesideTheFirst()
+        Client.Run(AddressOf EmployeeScenario)
+    End Sub
+
+    Private Shared Sub EmployeeScenario()
+        Dim org As Integer = 1 + CInt(Rows("select coalesce(max(OrgCode), 36000) from EmployeeMaster").Rows(0)(0))
+        Dim screen As New bEmployeeMaster With {.Code = "E1", .DepartmentCode = 1, .OrgCode = org, .OrgMobileNo = "9820000001", .CustNo = 11}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        screen.Code = "E2" : screen.OrgMobileNo = "9820000002" : screen.CustNo = 12
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim staff As DataTable = New bEmployeeMaster().GetList(1, org)
+        Assert.Equal({"E1:9820000001:11", "E2:9820000002:12"}, staff.Rows.Cast(Of DataRow).Select(Function(r) r("Code") & ":" & r("OrgMobileNo") & ":" & r("CustNo")).ToArray())
+
+        ' A code kept at no department and organisation, entered for this organisation from a fresh
+        ' screen, is stored with the values entered; the kept one stays as it was.
+        Dim code As String = "J36-" & org
+        Assert.True(New bEmployeeMaster With {.Code = code, .OrgMobileNo = "9820000003"}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bEmployeeMaster With {.Code = code, .DepartmentCode = 1, .OrgCode = org, .OrgMobileNo = "9820000004", .CustNo = 13}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim kept As DataTable = Rows("select OrgCode, OrgMobileNo, CustNo from EmployeeMaster where Code = '" & code & "' order by OrgCode")
+        Assert.Equal({"0:9820000003:", org & ":9820000004:13"}, kept.Rows.Cast(Of DataRow).Select(Function(r) r(0) & ":" & r(1) & ":" & r(2)).ToArray())
+    End Sub
 
     <Fact>
     Public Sub TwoCustomerRequestsWaitAndTheDeliveredOneIsNoLongerPending()
