@@ -139,10 +139,9 @@ Partial Public Class bDailyTransactions
 
     'Function Added To Mark A Transfer Transaction For Deletion (Will Be Authorised/Rejected Later)
     Public Function MarkDeletionTransferBatch(ByVal pBranchId As Integer, ByVal pTrnDate As Object, ByVal pScrollID As Integer, ByVal pDelOpr As Integer, ByVal pDelNode As Integer) As Boolean
-        Dim vArr1, vArr2 As Object
+        Dim vArr2 As Object
         Dim intTrnAuto As Integer
         Dim intDepositNumber As Integer
-        Dim i As Integer
         Dim blnResult As Boolean
         Dim dclsDailyTrans As dDailytransactions
         Dim dtBalances As New DataTable
@@ -238,10 +237,9 @@ Partial Public Class bDailyTransactions
         End Try
     End Function
     Public Function DeleteTransferBatch(ByVal pBranchId As Int32, ByVal pScrollID As Int32, ByVal pTrnDate As Object, ByVal pRecordNo As Integer, ByVal pDelOpr As Integer, ByVal pDelNode As Integer) As Boolean
-        Dim vArr1, vArr2 As Object
+        Dim vArr2 As Object
         Dim intTrnAuto As Integer
         Dim intDepositNumber As Integer
-        Dim i As Integer
         Dim blnResult As Boolean
         Dim dclsDailyTrans As dDailytransactions
         Dim dtBalances As New DataTable

@@ -257,9 +257,7 @@ Public Class bDeliveryChennels
             Dim l_bDepositMaster As bDepositMaster
             Dim l_MaxAmt As Decimal
             Dim l_OptLevel As Short
-            Dim l_ChildAccounts As Object
             Dim lChildAcDetails As Object
-            Dim i As Short
             lRs = New DataTable
             l_bDeliveryChannelRights = New bDeliveryChannelRights
             l_bAccounts = New bAccounts
