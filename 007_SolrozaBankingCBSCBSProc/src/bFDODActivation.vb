@@ -360,8 +360,8 @@ Public Class bFDODActivation
         Next
         FillAcTypeIntParam()
 
-        ' This repeats the rate derivation of isValidFDODActivationDTL. ApplicableIntRate is not
-        ' stored on the rows; each row keeps its deposit's own OD rate in FDODIntRate.
+        ' This repeats the rate derivation of isValidFDODActivationDTL. Every row stores
+        ' ApplicableIntRate in FDODIntRate, where PassReject reads it back.
         If InterestTypeInd = 3 Then
           ApplicableIntRate = mvarInterestRate
         ElseIf InterestTypeInd = 2 Then
@@ -396,7 +396,7 @@ Public Class bFDODActivation
             .Margin = vrFDODAct(i).Margin
             .ActivationDate = WorkingDate
             .LimitEffectiveDate = vrFDODAct(i).LimitEffectiveDate
-            .FDODIntRate = Val(CStr(vrFDODAct(i).crDepODRate))
+            .FDODIntRate = ApplicableIntRate
             .SecurityCode = SecurityCode
             .InsertUpdateRecord(DataUpdateEnum.Insert)
           End With

@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed, and a
-' branch's share of it;
+' branch's share of it; an overdraft against an FD activated at the rate entered for it;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
 ' and the older one's premature closure values.
 Public Class DepositJobTests
@@ -210,6 +210,28 @@ Public Class DepositJobTests
         Assert.False(beyond.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0466"), start + 99) & "|", beyond.ErrorStr)
         Assert.Equal(0, New dFDBranchStock().GetRecord(0, "select * from fdbranchstock where series='J16' and endingno=" & (start + 199)).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnODAgainstAnFDIsActivatedAtTheRateEnteredForIt()
+        Client.Run(AddressOf ActivationScenario)
+    End Sub
+
+    ' An overdraft of 8000 against an FD (rate 7.5, OD rate 9.5) entered at a rate of 11 (rate type 3,
+    ' bFDODActivation.CreateFDODActivation): the batch row keeps 11, the rate its authorisation applies.
+    Private Shared Sub ActivationScenario()
+        Dim cust As Integer = NewCustomer(1001, "KAVYA NAIR", "MS")
+        Dim od As Double = OpenAccountAt(1001, "KAVYA NAIR", 10, cust, Checker())
+        Dim fd As Double = OpenAccountAt(1001, "KAVYA NAIR", 20, cust, Checker())
+        Dim act As New bFDODActivation With {.Acno = od, .BranchCode = 1001, .CustNo = cust, .BankCrLineNo = 1, .FDODInd = 1,
+            .InterestTypeInd = 3, .InterestRate = 11, .Operator_Renamed = 1}
+        Dim dep As New bFDODActivation.FDODData With {.dblDepAcno = fd, .intDepNo = 1, .CrDepAmt = 10000D, .crDepIntRate = 7.5,
+            .crAvailAmt = 9000D, .crActivatedAmt = 8000D, .crDepODRate = 9.5D, .Margin = 10D}
+        Assert.True(act.CreateFDODActivation({dep}))
+        Dim row As New bFDODActivationTable
+        Assert.True(row.GetRecord(CInt(New Db().Scalar("select max(BatchID) from FDODActivation where Acno = " & od)), 1))
+        Assert.Equal(8000D, row.ActivateAmt)
+        Assert.Equal(11D, row.FDODIntRate)
     End Sub
 
     <Fact>
