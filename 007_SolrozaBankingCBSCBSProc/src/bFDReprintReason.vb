@@ -17,7 +17,7 @@ Partial Public Class bFDReprintReason
 	Private mvarIsAuthorised As Byte
 	Private mvarStatus As Short
 
-	Dim rsMain As New DataTable
+	Dim rsMain As DataTable
 
 
     Public Property FDPrintCode() As Short

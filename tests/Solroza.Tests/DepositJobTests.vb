@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.Enums
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed, and a
-' branch's share of it; an overdraft against an FD activated at the rate entered for it;
+' branch's share of it; an overdraft against an FD activated at the rate entered for it; a reprint reason;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
 ' and the older one's premature closure values.
 Public Class DepositJobTests
@@ -232,6 +232,20 @@ Public Class DepositJobTests
         Assert.True(row.GetRecord(CInt(New Db().Scalar("select max(BatchID) from FDODActivation where Acno = " & od)), 1))
         Assert.Equal(8000D, row.ActivateAmt)
         Assert.Equal(11D, row.FDODIntRate)
+    End Sub
+
+    <Fact>
+    Public Sub AReprintReasonIsEntered()
+        Client.Run(AddressOf ReprintScenario)
+    End Sub
+
+    ' A reason for reprinting FD receipts entered on a fresh object (bFDReprintReason) and read back.
+    Private Shared Sub ReprintScenario()
+        Dim code As Short = CShort(New Db().Scalar("select isnull(max(FDPrintCode),0)+1 from FDReprintReason"))
+        Assert.True(New bFDReprintReason With {.FDPrintCode = code, .FDPrintReason = "RECEIPT TORN", .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim reason As New bFDReprintReason
+        Assert.True(reason.GetRecord(code))
+        Assert.Equal("RECEIPT TORN", reason.FDPrintReason)
     End Sub
 
     <Fact>
