@@ -408,6 +408,23 @@ Public Class bFDReprint
         End Try
     End Function
 
+    ''' <summary>
+    ''' Loads the deposit's latest request. Returns True only when one is found; otherwise the
+    ''' properties keep their previous values.
+    ''' </summary>
+    Public Function GetRecordByDeposit(ByVal pAcNo As Double, ByVal pDepositNo As Integer) As Boolean
+        Const conSubName As String = "GetRecordByDeposit"
+        Try
+            rsMain = New dFDReprint().GetRecordByDeposit(pAcNo, pDepositNo)
+            If rsMain.Rows.Count <> 0 Then
+                FillProperties()
+                Return True
+            End If
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, conSubName, g_modName)
+        End Try
+    End Function
+
     Public Function InsertUpdateRecord(ByRef UpdateMode As Enums.EnumClass.DataUpdateEnum) As Boolean
         Dim rsTemp As New dFDReprint
         Const conSubName As String = "InsertUpdateRecord"
@@ -583,10 +600,10 @@ Public Class bFDReprint
                 Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0661") & "|"
                 IsValid = False
             End If
-            If lFDReprint.GetRecord(Acno, DepositNo) Then
-                ' A reprint record with Status 9, the value PassReject sets on reject, blocks a
-                ' new request. This applies only when its NewReceiptNo is null, empty or only
-                ' spaces.
+            If lFDReprint.GetRecordByDeposit(Acno, DepositNo) Then
+                ' The deposit's latest reprint request blocks a new one when it has Status 9, the
+                ' value PassReject sets on reject. This applies only when its NewReceiptNo is null,
+                ' empty or only spaces.
                 If lFDReprint.Status = 9 Then
                     If String.IsNullOrEmpty(lFDReprint.NewReceiptNo) OrElse lFDReprint.NewReceiptNo.Trim() = "" Then
                         Me.ErrorStr = Me.ErrorStr & GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0665") & "|"

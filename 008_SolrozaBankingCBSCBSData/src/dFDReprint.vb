@@ -38,6 +38,17 @@ Public Class dFDReprint
     End Function
 
     ''' <summary>
+    ''' The deposit's reprint requests, the latest first.
+    ''' </summary>
+    Public Function GetRecordByDeposit(ByVal pAcno As Double, ByVal pDepositNo As Integer) As DataTable
+        Try
+            Return OpenParamTable(TableName, dbHelper.GetSelectQuery(TableName) & " where Acno = @p0 and DepositNo = @p1 order by Auto desc", pAcno, pDepositNo)
+        Catch ex As Exception
+            Throw LANVOVEXError(ex, "GetRecordByDeposit", gModuleName, True)
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Auto numbers are set here only on PostgreSQL. On other database types, added rows are saved
     ''' without auto being assigned.
     ''' </summary>

@@ -7,7 +7,8 @@ Imports Solroza.Banking.CBS.Enums
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed, and a
-' branch's share of it; an overdraft against an FD activated at the rate entered for it; a reprint reason;
+' branch's share of it; an overdraft against an FD activated at the rate entered for it; a reprint reason, and a
+' rejected reprint request that stops another;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
 ' and the older one's premature closure values.
 Public Class DepositJobTests
@@ -235,17 +236,26 @@ Public Class DepositJobTests
     End Sub
 
     <Fact>
-    Public Sub AReprintReasonIsEntered()
+    Public Sub AReprintReasonIsEnteredAndARejectedReprintRequestStopsAnother()
         Client.Run(AddressOf ReprintScenario)
     End Sub
 
-    ' A reason for reprinting FD receipts entered on a fresh object (bFDReprintReason) and read back.
+    ' A reason for reprinting FD receipts entered on a fresh object (bFDReprintReason) and read back; a reprint
+    ' request for a deposit, rejected by the checker (bFDReprint.PassReject): a new request for the deposit is
+    ' refused with the message for a rejected one.
     Private Shared Sub ReprintScenario()
         Dim code As Short = CShort(New Db().Scalar("select isnull(max(FDPrintCode),0)+1 from FDReprintReason"))
         Assert.True(New bFDReprintReason With {.FDPrintCode = code, .FDPrintReason = "RECEIPT TORN", .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim reason As New bFDReprintReason
         Assert.True(reason.GetRecord(code))
         Assert.Equal("RECEIPT TORN", reason.FDPrintReason)
+        Dim fd As Double = OpenAccountAt(1001, "NEHA JOSHI", 20, NewCustomer(1001, "NEHA JOSHI", "MS"), Checker(), True)
+        Assert.True(New bFDReprint With {.Acno = fd, .DepositNo = 1, .ReprintCode = code, .Remark = "RECEIPT TORN", .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim auto As Integer = CInt(New Db().Scalar("select max(Auto) from FDReprint where Acno = " & fd))
+        Assert.True(New bFDReprint().PassReject(Checker(), auto, EnumClass.TransactionPassRejectEnum.Reject))
+        Dim again As New bFDReprint With {.Acno = fd, .DepositNo = 1, .ReprintCode = code, .Operator_Renamed = 1}
+        Assert.False(again.IsValid())
+        Assert.Contains(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0665") & "|", again.ErrorStr)
     End Sub
 
     <Fact>
