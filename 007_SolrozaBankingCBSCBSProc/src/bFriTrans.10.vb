@@ -240,7 +240,7 @@ Public Class bFriTransMaster
             .Rows(0).Item("IsReverse") = IsReverse
         End With
     End Sub
-    Public Function GetRecord(ByVal AutoNo As Short) As Boolean
+    Public Function GetRecord(ByVal AutoNo As Integer) As Boolean
         Dim objDB As Solroza.Banking.CBS.CBSData.dFriTransMaster
         Try
             objDB = New Solroza.Banking.CBS.CBSData.dFriTransMaster
@@ -363,9 +363,9 @@ Public Class bFriTransMaster
             With rsMain
                 Dim objChanges As New bChangeHistory
 
-                If GetShortValue(.Rows(0).Item("Auto")) <> Auto_Renamed Then
+                If GetIntegerValue(.Rows(0).Item("Auto")) <> Auto_Renamed Then
                     bDataChanged = True
-                    objChanges.AddChanges(CorrectedBranchCode, iBatchID, "FriTransMaster", "Auto", GetShortValue(.Rows(0).Item("Auto")), "Old Auto : " & GetShortValue(.Rows(0).Item("Auto")), Auto_Renamed, "New Auto: " & Auto_Renamed, Auto_Renamed, 0, d, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Auto_Renamed, 0, Nothing, Nothing)
+                    objChanges.AddChanges(CorrectedBranchCode, iBatchID, "FriTransMaster", "Auto", GetIntegerValue(.Rows(0).Item("Auto")), "Old Auto : " & GetIntegerValue(.Rows(0).Item("Auto")), Auto_Renamed, "New Auto: " & Auto_Renamed, Auto_Renamed, 0, d, CorrectedOpr, CorrectedOpr, 1, CorrectedNode, DBNull.Value, Auto_Renamed, 0, Nothing, Nothing)
                 End If
 
                 ' Adding "" turns Nothing into "", and both sides are trimmed, so differences only

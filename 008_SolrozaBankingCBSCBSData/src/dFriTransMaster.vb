@@ -17,7 +17,7 @@ Public Class dFriTransMaster
     ''' A given sQuery is run as it stands and PrimKey is ignored; otherwise the row with Auto =
     ''' PrimKey is read.
     ''' </summary>
-    Public Function GetRecord(ByRef PrimKey As Short, Optional ByRef sQuery As Object = Nothing) As DataTable
+    Public Function GetRecord(ByRef PrimKey As Integer, Optional ByRef sQuery As Object = Nothing) As DataTable
         'For a record in Fri Trans Master Table.  
         Try
             Dim SQry As String

@@ -9,7 +9,8 @@ Imports Solroza.Banking.CBS.Enums
 ' branches back on 14-Dec, open, when it ends, on the database of its own it runs on; so does the day
 ' begin from 31-Dec, which opens January's transaction table and copies December's month-end balances,
 ' and so does the year end on 31-Mar-2027 (the bank's year end): the PL heads' balances go to the
-' currency's year-end head and the day begin moves the bank's year end on by a year.
+' currency's year-end head and the day begin moves the bank's year end on by a year. A transfer master entry
+' numbered past 32767 is loaded and edited.
 Public Class DayEndJobTests
 
     Private Const Branch As Integer = 26
@@ -57,6 +58,27 @@ Public Class DayEndJobTests
 
     ' The day begin works on the whole bank (the day's vouchers to the month table, every branch to
     ' the next date), so it runs on a database of its own that no other test shares (.ci/run).
+    <Fact>
+    Public Sub ATransferMasterEntryNumberedPastTheShortRangeIsLoadedAndEdited()
+        Client.Run(AddressOf MasterScenario)
+    End Sub
+
+    ' A transfer master entry (FriTransMaster: the account pair of an automatic transfer) numbered above
+    ' 32767, loaded and edited through bFriTransMaster.
+    Private Shared Sub MasterScenario()
+        Dim db As New Db
+        Dim auto As Integer = Math.Max(40000, CInt(db.Scalar("select isnull(max(Auto),0)+1 from FriTransMaster")))
+        db.Execute("insert into FriTransMaster (Auto, FromAcNo, ToAcNo, TransferIndicator, IsReverse) values (" & auto & ", " & DrHead & ", " & CrHead & ", 'R', 0)")
+        Dim entry As New bFriTransMaster With {.CorrectedOpr = 1, .CorrectedNode = 3, .CorrectedBranchCode = 1001}
+        Assert.True(entry.GetRecord(auto))
+        Assert.Equal(DrHead, entry.FromAcNo)
+        entry.ToAcNo = InitHead
+        Assert.True(entry.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim back As New bFriTransMaster
+        Assert.True(back.GetRecord(auto))
+        Assert.Equal(InitHead, back.ToAcNo)
+    End Sub
+
     <Fact>
     Public Sub TheDayBeginsOnTheNextWorkingDayAndTheOldDateIsClosed()
         Client.Run(AddressOf DayBeginScenario, "cbsdaybegin")
