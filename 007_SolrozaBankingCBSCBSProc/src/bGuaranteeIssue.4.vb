@@ -350,9 +350,9 @@ Skipvouchers:
                             blnStatus = False
                         End If
 
-                        ' Vouchers are posted only when SkipBGIssueVouchers is 0. Their
-                        ' outcome sets the final blnStatus.
-                        If Val(ConfigurationManager.AppSettings("SkipBGIssueVouchers") & "") = 0 Then
+                        ' Vouchers are posted only when the guarantee was authorised above and
+                        ' SkipBGIssueVouchers is 0. Their outcome sets the final blnStatus.
+                        If blnStatus AndAlso Val(ConfigurationManager.AppSettings("SkipBGIssueVouchers") & "") = 0 Then
                             If PostAcEntriesOnBGIssue() Then
                                 blnStatus = True
                             Else
