@@ -11,8 +11,7 @@ Partial Public Class bGuaranteeIssue
                 Status = eGuaranteeStatus.Reject
                 ' A rejection is still marked as authorised; Status holds the outcome.
                 RetireAuthorised = 1
-                Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
-                Return True
+                Return Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
                 Return False
