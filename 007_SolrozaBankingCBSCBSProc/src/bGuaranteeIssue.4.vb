@@ -535,8 +535,7 @@ Exit_Function:
                 CancelSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Issued
                 CancelAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.Update, True)
-                Return True
+                Return InsertUpdateRecord(DataUpdateEnum.Update, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
                 Return False
@@ -604,8 +603,7 @@ Exit_Function:
                 RevokeSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Issued
                 RevokeAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.Update, True)
-                Return True
+                Return InsertUpdateRecord(DataUpdateEnum.Update, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If

@@ -66,8 +66,7 @@ Partial Public Class bGuaranteeIssue
                 Me.InvokeSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Reject
                 InvokeAuthorised = 1
-                Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
-                Return True
+                Return Me.InsertUpdateRecord(DataUpdateEnum.AuthoriseRecord, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If
