@@ -144,11 +144,12 @@ Partial Public Class bGuaranteeIssue
 
                 ' The DPG check below uses GuaranteeType as it stands after this call.
                 FillProperties()
+                DPGRepaySchd = ""
                 If GuaranteeType = eGuaranteeType.DeferredPaymentGuarantee Then
                     rst = ddata.GetRecords(pAcno, pGntNo)
                     If Not rst Is Nothing AndAlso rst.Rows.Count > 0 Then
-                        ' When no schedule rows exist, DPGRepaySchd is not assigned and keeps any
-                        ' earlier value.
+                        ' When no schedule rows exist, DPGRepaySchd stays empty, as it does for
+                        ' any other guarantee type.
                         DPGRepaySchd = GetStrings(rst, "^", "|")
                     End If
                     rst = Nothing

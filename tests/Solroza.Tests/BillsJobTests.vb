@@ -582,6 +582,57 @@ Public Class BillsJobTests
     End Function
 
     <Fact>
+    Public Sub AGuaranteeLoadedAfterAnotherShowsOnlyItsOwnRepaymentSchedule()
+        Client.Run(AddressOf GuaranteeRecordsScenario)
+    End Sub
+
+    ' Under a guarantee limit of 200000 on a fresh account (J22's guarantee type), a deferred payment
+    ' guarantee of 50000 repaid in two instalments and a plain guarantee of 40000 are entered. One screen
+    ' shows the deferred one, then the plain one: the plain one shows no repayment schedule.
+    Private Shared Sub GuaranteeRecordsScenario()
+        Dim bgAc As Double = GuaranteeAccountUnderLimit("J22 BUILDER BG")
+        Dim dpg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 50000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = EnumClass.eGuaranteeType.DeferredPaymentGuarantee, .VoucherType = "J22",
+            .GrntPeriodMM = 6, .EffectiveDate = WorkingDate, .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7),
+            .DPGRepaySchd = "25000^" & WorkingDate.AddMonths(3).ToString("yyyy-MM-dd") & "|25000^" & WorkingDate.AddMonths(6).ToString("yyyy-MM-dd"),
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(dpg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), dpg.ErrorStr)
+        Dim plain As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 40000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7),
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(plain.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), plain.ErrorStr)
+
+        Dim shown As New bGuaranteeIssue
+        Assert.True(shown.GetRecord(bgAc, dpg.GuaranteeNo))
+        Assert.Contains("25000", shown.DPGRepaySchd)
+        Assert.True(shown.GetRecord(bgAc, plain.GuaranteeNo))
+        Assert.Equal("", shown.DPGRepaySchd & "")
+    End Sub
+
+    ' A fresh account with a credit line and a guarantee limit of 200000 on it, passed, under J22's
+    ' guarantee type and heads (entered once).
+    Private Shared Function GuaranteeAccountUnderLimit(ByVal name As String) As Double
+        FourDigitBranch(Br, "J22 BRANCH")
+        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
+        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
+        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
+        Dim ctrl As New bGuaranteeCtrl
+        If Not ctrl.GetRecord("J22") Then Assert.True(NewGuaranteeType().InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim bgAc As Double = OpenAccountAt(Br, name)
+        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
+            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
+        Return bgAc
+    End Function
+
+    <Fact>
     Public Sub RejectingPendingBillCollectionsLeavesThePassedOnesPassed()
         Client.Run(AddressOf BillCollectionScenario)
     End Sub
