@@ -202,6 +202,7 @@ Partial Public Class bGuaranteeIssue
                         If (.InsertUpdateRecord(DataUpdateEnum.Insert)) Then
                             vScrollId = .ScrollID
                             FlashMsg = FlashMsg & String.Format(GetBusinessMessage(BusinessResource.CommonResource, "Msg0744"), .AcNo, .Amount, .TrnAuto) & "|"
+                            RevertGuaranteeAppropriation = True
                         Else
                             ErrorStr = ErrorStr & lDailyTransaction.ErrorStr
                             RevertGuaranteeAppropriation = False
@@ -209,6 +210,8 @@ Partial Public Class bGuaranteeIssue
                         End If
                     End If
                 End With
+            Else
+                RevertGuaranteeAppropriation = True
             End If
         Catch ex As Exception
             Throw LANVOVEXError(ex, "RevertGuaranteeAppropriation", g_modName)

@@ -608,6 +608,8 @@ Public Class BillsJobTests
         Assert.Contains("25000", shown.DPGRepaySchd)
         Assert.True(shown.GetRecord(bgAc, plain.GuaranteeNo))
         Assert.Equal("", shown.DPGRepaySchd & "")
+        ' Its commission appropriation reverted on a cancel: with no charge to revert, reported done.
+        Assert.True(shown.RevertGuaranteeAppropriation(3))
     End Sub
 
     ' A fresh account with a credit line and a guarantee limit of 200000 on it, passed, under J22's
