@@ -144,10 +144,9 @@ Public Class bGuaranteeDocument
             oBusiness = New dGuaranteeDocument
 
             ' With no row loaded, the record is fetched by the current AcNo, LimitNo and
-            ' FileNumber. GetRecord replaces this empty table with the one the data layer returns.
+            ' FileNumber into rsMain. The properties keep the values the caller set.
             If rsMain Is Nothing OrElse rsMain.Rows.Count = 0 Then
-                rsMain = New DataTable
-                GetRecord(AcNo, LimitNo, FileNumber)
+                rsMain = oBusiness.GetRecord(AcNo, LimitNo, FileNumber, Nothing)
             End If
 
             ' FillRs writes only the first row. When the table came back empty, the row added here

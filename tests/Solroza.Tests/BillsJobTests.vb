@@ -610,6 +610,17 @@ Public Class BillsJobTests
         Assert.Equal("", shown.DPGRepaySchd & "")
         ' Its commission appropriation reverted on a cancel: with no charge to revert, reported done.
         Assert.True(shown.RevertGuaranteeAppropriation(3))
+
+        ' A deed kept with the plain guarantee, then renamed from a fresh screen that did not load it first:
+        ' the new name and content are stored.
+        Dim deed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileName = "J22 DRAFT.PDF", .Document = New Byte() {37, 80, 68, 70}}
+        Assert.True(deed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim renamed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileNumber = 1S, .FileName = "J22 SIGNED.PDF", .Document = New Byte() {37, 80, 68, 70, 49}}
+        Assert.True(renamed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim kept As New bGuaranteeDocument
+        Assert.True(kept.GetRecord(bgAc, plain.GuaranteeNo, 1S))
+        Assert.Equal("J22 SIGNED.PDF", kept.FileName)
+        Assert.Equal(New Byte() {37, 80, 68, 70, 49}, CType(kept.Document, Byte()))
     End Sub
 
     ' A fresh account with a credit line and a guarantee limit of 200000 on it, passed, under J22's
