@@ -7,7 +7,7 @@ Imports Solroza.Banking.CBS.CBSData
 
 ''' <summary>
 ''' Holds one scanned document attached to a guarantee limit. The row last loaded stays in rsMain
-''' and is the row written back on save.
+''' and is the row written back on an update.
 ''' </summary>
 Public Class bGuaranteeDocument
     Inherits BusinessCommon
@@ -149,9 +149,12 @@ Public Class bGuaranteeDocument
                 rsMain = oBusiness.GetRecord(AcNo, LimitNo, FileNumber, Nothing)
             End If
 
-            ' FillRs writes only the first row. When the table came back empty, the row added here
-            ' is that first row.
-            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then rsMain.Rows.Add(rsMain.NewRow)
+            ' FillRs writes only the first row. An insert clears the rows held, so the row added
+            ' here is that first row.
+            If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
+                rsMain.Rows.Add(rsMain.NewRow)
+            End If
 
             FillRs()
 

@@ -612,7 +612,8 @@ Public Class BillsJobTests
         Assert.True(shown.RevertGuaranteeAppropriation(3))
 
         ' A deed kept with the plain guarantee, then renamed from a fresh screen that did not load it first:
-        ' the new name and content are stored.
+        ' the new name and content are stored. Shown again, then a second deed added on the same screen:
+        ' numbered 2, the first left as it was.
         Dim deed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileName = "J22 DRAFT.PDF", .Document = New Byte() {37, 80, 68, 70}}
         Assert.True(deed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Dim renamed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileNumber = 1S, .FileName = "J22 SIGNED.PDF", .Document = New Byte() {37, 80, 68, 70, 49}}
@@ -621,6 +622,12 @@ Public Class BillsJobTests
         Assert.True(kept.GetRecord(bgAc, plain.GuaranteeNo, 1S))
         Assert.Equal("J22 SIGNED.PDF", kept.FileName)
         Assert.Equal(New Byte() {37, 80, 68, 70, 49}, CType(kept.Document, Byte()))
+        kept.FileName = "J22 BOND.PDF" : kept.Document = New Byte() {66}
+        Assert.True(kept.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim first As New bGuaranteeDocument, second As New bGuaranteeDocument
+        Assert.True(first.GetRecord(bgAc, plain.GuaranteeNo, 1S))
+        Assert.True(second.GetRecord(bgAc, plain.GuaranteeNo, 2S))
+        Assert.Equal({"J22 SIGNED.PDF", "J22 BOND.PDF"}, {first.FileName, second.FileName})
     End Sub
 
     ' A fresh account with a credit line and a guarantee limit of 200000 on it, passed, under J22's
