@@ -297,15 +297,15 @@ Partial Public Class bGuaranteeIssue
             If pComm > 0 And lngRefAcNo > 0 Then
                 'If the branches system date has to be used, the Repective Branch function to be used
                 With objDT
-                    ' The reference account is credited first; the same object is then reused for
-                    ' the debit leg, so amount, dates, operators and nodes carry over and only
+                    ' The reference account is debited first; the same object is then reused for
+                    ' the credit leg, so amount, dates, operators and nodes carry over and only
                     ' AcNo, CrDr and Particulars change.
                     .TrnProcessType = Enums.EnumClass.TransProcessEnum.NoValidationRequired
                     .AcNo = ReferenceAcNo
                     .BranchCode = BranchCode
                     .TrnDate = FetchWorkingDate(BranchCode)
                     .TrnType = TransactionTypeEnum.Commission
-                    .CrDr = TransactionNatureEnum.Credit
+                    .CrDr = TransactionNatureEnum.Debit
                     .Particulars = " Commission for Guarantee Extend"
                     .SystemGenerated = 1
                     .OperatorID = Operator_Renamed
@@ -335,7 +335,7 @@ Partial Public Class bGuaranteeIssue
                         Return False
                     End If
                     .AcNo = lngRefAcNo
-                    .CrDr = TransactionNatureEnum.Debit
+                    .CrDr = TransactionNatureEnum.Credit
                     .Particulars = " Commission for Guarantee Extend to " & AcNo
                     .CurrencyCode = pCurrencyCode
                     If .IsValid() Then
