@@ -20,8 +20,8 @@ Partial Public Class bGuaranteeIssue
     ''' <summary>
     ''' Posts a credit to the guarantee asset account and a debit of the same Amount to the
     ''' liability account, with a customer voucher after the asset entry. It returns False after
-    ''' appending to ErrorStr on a lookup or insert failure, and wraps any exception with the
-    ''' method and module name.
+    ''' appending to ErrorStr on a lookup, validation or insert failure, and wraps any exception
+    ''' with the method and module name.
     ''' </summary>
     Private Function PostAcEntriesOnBGInvoke() As Boolean
         Dim iDailyTransactions As bDailyTransactions
@@ -110,13 +110,17 @@ Partial Public Class bGuaranteeIssue
                         PostAcEntriesOnBGInvoke = False
                         Exit Function
                     End If
+                Else
+                    ErrorStr += iDailyTransactions.ErrorStr
+                    PostAcEntriesOnBGInvoke = False
+                    Exit Function
                 End If
 
                 'Credit LiabilityAc Of Group
                 .TrnProcessType = EnumClass.TransProcessEnum.tpBatchWise
                 ' Every field the customer voucher changed is set again here, because the same
-                ' object is reused. This block runs whether or not the asset entry passed
-                ' IsValid; only a failed insert stops before it.
+                ' object is reused. An asset entry that fails IsValid or its insert stops before
+                ' this block.
                 .AcNo = iBGCtrl.LiabilityAcNo
                 .BranchCode = BranchCode
                 .TrnDate = vTrnDate

@@ -581,6 +581,86 @@ Public Class BillsJobTests
             .CurrencyCode = "INR", .Operator_Renamed = 1}
     End Function
 
+    ' A guarantee's invocation passed after the branch's day end (the branch locked): its contra vouchers
+    ' are refused, and so is the pass, with the voucher's own message.
+    <Fact>
+    Public Sub AnInvocationPassedAfterTheBranchIsLockedIsRefused()
+        Client.Run(AddressOf LockedInvokeScenario)
+    End Sub
+
+    Private Shared Sub LockedInvokeScenario()
+        Dim sb As Double, bgAc As Double
+        Dim no As Integer = PassedGuarantee("J22 INVOKE", sb, bgAc)
+        Dim inv As New bGuaranteeIssue
+        Assert.True(inv.GetRecord(bgAc, no))
+        inv.Status = EnumClass.eGuaranteeStatus.Invoked : inv.InvokeOperator = 1
+        Assert.True(inv.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), inv.ErrorStr)
+        Dim db As New Db()
+        Dim pass As New bGuaranteeIssue
+        Dim passed As Boolean
+        db.Execute("update branchmaster set systemlock = 1 where code = " & Br)
+        Try
+            passed = pass.PassInvoke(bgAc, no, 2)
+        Finally
+            db.Execute("update branchmaster set systemlock = 0 where code = " & Br)
+        End Try
+        Assert.False(passed)
+        Assert.StartsWith(pass.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0015") & "|", pass.ErrorStr)
+        Assert.Equal(0, Rows("select * from dailytransactions where particulars = ' Contra for BG Invoke Against " & bgAc & "'").Rows.Count)
+    End Sub
+
+    ' A guarantee limit entered with a new guarantee account is passed with the account; where the customer
+    ' has no credit line for it, the pass is refused with the code's own message.
+    <Fact>
+    Public Sub ANewAccountsGuaranteeLimitWithoutACreditLineIsNotPassed()
+        Client.Run(AddressOf LimitWithoutLineScenario)
+    End Sub
+
+    Private Shared Sub LimitWithoutLineScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim bgAc As Double = OpenAccountAt(Br, "J22 NO LINE BG")
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 50000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1),
+            .Operator_Renamed = 1, .IsEntryFromNewAcOpen = True}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Dim pass As New bGuaranteeLimit With {.IsEntryFromNewAcOpen = True}
+        Assert.False(pass.Pass(bgAc, 1, 2))
+        Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0766") & "|", pass.ErrorStr)
+    End Sub
+
+    ' A guarantee of 100000 of type J22 on a new guarantee account under a passed limit of 200000, with 10%
+    ' margin from a funded SB account (the reference account), entered and passed. Returns its number.
+    Private Shared Function PassedGuarantee(ByVal name As String, ByRef sb As Double, ByRef bgAc As Double) As Integer
+        FourDigitBranch(Br, "J22 BRANCH")
+        CreatePostingProcedures()
+        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
+        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
+        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        Dim ctrl As New bGuaranteeCtrl
+        If Not ctrl.GetRecord("J22") Then Assert.True(NewGuaranteeType().InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        sb = OpenAccountAt(Br, name)
+        TransferAt(Br, IncomeHead, sb, 20000D, "J22 MARGIN MONEY")
+        bgAc = OpenAccountAt(Br, name & " BG")
+        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
+            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
+        Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bg.ErrorStr)
+        Dim passIssue As New bGuaranteeIssue
+        Assert.True(passIssue.PassIssue(bgAc, bg.GuaranteeNo, 2, 3), passIssue.ErrorStr)
+        Return bg.GuaranteeNo
+    End Function
+
     <Fact>
     Public Sub AGuaranteeLoadedAfterAnotherShowsOnlyItsOwnRepaymentSchedule()
         Client.Run(AddressOf GuaranteeRecordsScenario)
