@@ -149,6 +149,10 @@ Partial Public Class bGuaranteeIssue
                         PostAcEntriesOnBGInvoke = False
                         Exit Function
                     End If
+                Else
+                    ErrorStr += iDailyTransactions.ErrorStr
+                    PostAcEntriesOnBGInvoke = False
+                    Exit Function
                 End If
 
             End With
@@ -255,6 +259,10 @@ Partial Public Class bGuaranteeIssue
                         PostAcEntriesOnBGRevoke = False
                         Exit Function
                     End If
+                Else
+                    ErrorStr += iDailyTransactions.ErrorStr
+                    PostAcEntriesOnBGRevoke = False
+                    Exit Function
                 End If
 
                 'Credit LiabilityAc Of Group
@@ -288,6 +296,10 @@ Partial Public Class bGuaranteeIssue
                         PostAcEntriesOnBGRevoke = False
                         Exit Function
                     End If
+                Else
+                    ErrorStr += iDailyTransactions.ErrorStr
+                    PostAcEntriesOnBGRevoke = False
+                    Exit Function
                 End If
 
             End With
