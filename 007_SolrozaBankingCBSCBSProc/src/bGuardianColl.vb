@@ -122,7 +122,9 @@ Public Class bGuardianColl
             clsCol = New bGuardian
 
             rsTmp = clsCol.GetList(pAcNo, i)
-            strList = rsTmp.Rows.Count
+            ' FillCollection takes each record with its closing "|"; no rows (Nothing) give "".
+            strList = GetStrings(rsTmp, "^", "|")
+            If strList <> "" Then strList = strList & "|"
             Call FillCollection(strList)
 
             clsCol = Nothing

@@ -310,4 +310,25 @@ Public Class AccountJobTests
         Assert.Equal(0, CInt(log.Rows(0)("NewValue")))
     End Sub
 
+    ' A minor's account with its guardian entered: the account's guardians are read back as a list of one,
+    ' by name; an account without a guardian gives an empty list.
+    <Fact>
+    Public Sub AnAccountsGuardiansAreReadBackAsAList()
+        Client.Run(AddressOf GuardianScenario)
+    End Sub
+
+    Private Shared Sub GuardianScenario()
+        Dim acno As Double = OpenAccountAt(1001, "J06 MINOR")
+        Dim g As New bGuardian With {.BranchCode = 1001, .Acno = acno, .Name = "J06 GUARDIAN"}
+        Assert.True(g.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim list As New bGuardianColl
+        list.GetRecords(acno)
+        Assert.Equal(1S, list.Count)
+        Assert.Equal("J06 GUARDIAN", list.Item(1).Name)
+        Assert.Equal(acno, list.Item(1).Acno)
+        Dim none As New bGuardianColl
+        none.GetRecords(OpenAccountAt(1001, "J06 ADULT"))
+        Assert.Equal(0S, none.Count)
+    End Sub
+
 End Class
