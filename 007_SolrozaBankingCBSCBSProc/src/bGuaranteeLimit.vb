@@ -532,9 +532,7 @@ ExitFn:
                 ' again.
                 blnPass = True
 
-                Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
-                ' Pass returns True here without checking the result of InsertUpdateRecord.
-                Pass = True
+                Pass = Me.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update)
                 blnPass = False
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
