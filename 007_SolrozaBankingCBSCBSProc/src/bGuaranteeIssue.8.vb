@@ -193,7 +193,7 @@ Partial Public Class bGuaranteeIssue
                     .SystemGenerated = 1
                     .OperatorID = CancelOperator
                     .Supervisor = CancelSupervisor
-                    .Amount = CancelCharges
+                    .Amount = objBgDtls.CancelCharges
                     .EntryNode = EntryNode
                     .EntryTime = Now
                     .VoucherTakenFrom = ModuleTypesEnum.BankGuaranteeModule
