@@ -71,17 +71,17 @@ Public Class bInstructingAuthority
 
     ''' <summary>
     ''' If nothing has been loaded, the current Code is looked up first so the table has its
-    ''' columns. In new mode the appended row must be the first row, because FillRs writes only
-    ''' Rows(0). This holds only when the lookup found no row.
+    ''' columns; the properties set by the caller are kept. In new mode the new row is put first,
+    ''' because FillRs writes only Rows(0), so a row already loaded is left as stored.
     ''' </summary>
     Public Function InsertUpdateRecord(ByRef UpdateMode As DataUpdateEnum) As Boolean
         Try
             Dim dIF As New Solroza.Banking.CBS.CBSData.dInstructingAuthority
-            If rsMain Is Nothing Then rsMain = New DataTable : GetRecord(Code)
+            If rsMain Is Nothing Then rsMain = dIF.GetRecord(Code)
             Dim aRow As DataRow
             If UpdateMode = DataUpdateEnum.Insert Then
                 aRow = rsMain.NewRow()
-                rsMain.Rows.Add(aRow)
+                rsMain.Rows.InsertAt(aRow, 0)
             End If
 
             ' RecordChanges has to run before FillRs, while Rows(0) still holds the stored Descr

@@ -8,7 +8,8 @@ Imports Solroza.Banking.CBS.Enums
 ' which the customer master carries the mark, and an e-mail alert of the large credit goes to the
 ' alert type's address (written, listed as pending, marked sent); a large credit to the first one's account
 ' marked a suspicious transaction and listed against the account; the risk review amounts for one base
-' type (entered once).
+' type (entered once); two instructing authorities (the bodies that order a customer black-listed) entered
+' one after the other on one object, each stored as entered.
 Public Class AlertJobTests
 
     Private Shared ReadOnly WorkingDate As Date = #12/14/2026#
@@ -84,6 +85,19 @@ Public Class AlertJobTests
         End If
         Assert.Equal(200000D, risk.CrMediumRiskAmount)
         Assert.Equal(6, risk.HighReviewMonths)
+
+        Dim authority As New bInstructingAuthority With {.Code = CShort(New bInstructingAuthority().GetNextCode()), .Descr = "J29 RESERVE BANK"}
+        Assert.True(authority.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim firstCode As Short = authority.Code
+        authority.Code = CShort(authority.GetNextCode())
+        authority.Descr = "J29 FINANCIAL INTELLIGENCE UNIT"
+        Assert.True(authority.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim secondCode As Short = authority.Code
+        Dim stored As New bInstructingAuthority
+        Assert.True(stored.GetRecord(firstCode))
+        Assert.Equal("J29 RESERVE BANK", stored.Descr)
+        Assert.True(stored.GetRecord(secondCode))
+        Assert.Equal("J29 FINANCIAL INTELLIGENCE UNIT", stored.Descr)
     End Sub
 
 End Class
