@@ -14,9 +14,10 @@ Public Class bITaxPattern
     
     Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bITaxPattern"
     ''' <summary>
-    ''' Ending date given to every inserted pattern. It is converted with CDate when assigned.
+    ''' Ending date given to every inserted pattern: it stays open until a rate change ends it the
+    ''' day before the next one. It is converted with CDate when assigned.
     ''' </summary>
-    Const CSTITAXENDDATE As String = "31-Dec-2025"
+    Const CSTITAXENDDATE As String = "31-Dec-9999"
     Private mvarITAXNo As Short 'local copy
 
     Private mvarITAXRate As Decimal 'local copy

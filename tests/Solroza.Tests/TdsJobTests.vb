@@ -117,8 +117,8 @@ Public Class TdsJobTests
     End Function
 
     ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
-    ' and passed; the tax pattern runs to the end of the financial year (its entry ends it at the
-    ' code's default end date, so it is corrected as the client's edit screen does). Once.
+    ' and passed; the tax pattern, entered open-ended, is ended with the financial year as the client's
+    ' edit screen does. Once. A tax pattern entered under a new number is in force from its start.
     Private Shared Sub RatePatterns()
         If Not New bTDSRatePattern().GetRecord(TaxCode, WorkingDate) Then
             Dim tp As New bTDSRatePattern With {.TDSNo = TaxCode, .TDSRate = 10, .MinTDSRate = 10, .MaxTDSRate = 10, .Operator_Renamed = 1, .Remarks = "J24"}
@@ -131,6 +131,13 @@ Public Class TdsJobTests
 
         ' A pass of a tax code with no pattern authorises nothing and says so.
         Assert.False(New bITaxPattern().PassReject(2, TaxCode + 1000S, WorkingDate, EnumClass.TransactionPassRejectEnum.Pass))
+        Dim fresh As Short = CShort(Rows("select isnull(max(itaxno), 1999) + 1 from ITAXRatePattern where itaxno >= 2000").Rows(0)(0))
+        Dim entered As New bITaxPattern With {.ITAXNo = fresh, .ITAXRate = 10, .Limit = 10000D, .StartingDate = WorkingDate,
+            .Description = "J24 NEW TAX", .Operator_Renamed = 1, .Remarks = "J24", .CorrectionRemark = ""}
+        Assert.True(entered.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim inForce As New bITaxPattern
+        Assert.True(inForce.GetRecordForRateChange(fresh, WorkingDate))
+        Assert.True(CDate(inForce.EndingDate) > WorkingDate)
         Dim it As New bITaxPattern
         If it.GetRecord(TaxCode, WorkingDate) Then Return
         it = New bITaxPattern With {.ITAXNo = TaxCode, .ITAXRate = 10, .Limit = 10000D, .StartingDate = WorkingDate,
