@@ -14,10 +14,10 @@ Public Class bPLRRate
     ' (usually the same as the Public class-name).
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bPLRRate"
     ''' <summary>
-    ''' The fixed ending date given to the current row of a pattern: on insert, on a rate change and
+    ''' The open ending date given to the current row of a pattern: on insert, on a rate change and
     ''' when a rejected row is reopened.
     ''' </summary>
-    Private Const CSTPLRENDDATE As String = "31-Dec-2025"
+    Private Const CSTPLRENDDATE As String = "31-Dec-9999"
     Private mvarPLRNo As Short
     Private mvarPLRRate As Decimal
     Private mvarMinPLRRate As Decimal

@@ -141,8 +141,8 @@ Public Class InterestJobTests
     End Sub
 
     ' A prime lending rate (bPLRRate) under a new PLR pattern (type 2, bPatternMaster) is entered and
-    ' waits for authorisation (Authorised 0), not yet in force in the period it covers (bPLRRate closes
-    ' every new rate on its fixed end date, 31-Dec-2025, so the rate starts before it); then passed.
+    ' waits for authorisation (Authorised 0), not yet in force in the period it covers; then passed, it
+    ' stays in force, open-ended, after 2025.
     <Fact>
     Public Sub PrimeLendingRateWaitsForAuthorisation()
         Client.Run(AddressOf PrimeLendingRateScenario)
@@ -163,6 +163,7 @@ Public Class InterestJobTests
         Assert.True(New bPLRRate().PassReject(2, code, #4/1/2025#, EnumClass.TransactionPassRejectEnum.PASS))
         Assert.Single(New bPLRRate().GetListForEdit().Select("plrno = " & code))
         Assert.Equal(9.5D, CDec(Assert.Single(New bPLRRate().GetCurrentValidPLRList(#6/30/2025#).Select("plrno = " & code))("plrrate")))
+        Assert.Single(New bPLRRate().GetCurrentValidPLRList(#12/14/2026#).Select("plrno = " & code))
     End Sub
 
     <Fact>
