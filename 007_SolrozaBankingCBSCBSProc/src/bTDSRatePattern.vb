@@ -20,7 +20,7 @@ Partial Public Class bTDSRatePattern
     ''' This is the open-ended ending date for the current rate. It is held as text and stored into
     ''' the EndingDate column as it stands.
     ''' </summary>
-    Private Const CSTTDSENDDATE As String = "31-Dec-2025"
+    Private Const CSTTDSENDDATE As String = "31-Dec-9999"
     Private mvarTDSNo As Short
     Public Property TDSRate() As Decimal
         Get

@@ -118,7 +118,7 @@ Public Class TdsJobTests
 
     ' TDS pattern 24 (10%) and income tax pattern 24 (10% above 10000), entered from the working date
     ' and passed; the tax pattern, entered open-ended, is ended with the financial year as the client's
-    ' edit screen does. Once. A tax pattern entered under a new number is in force from its start.
+    ' edit screen does. Once. A TDS or tax pattern entered under a new number is in force from its start.
     Private Shared Sub RatePatterns()
         If Not New bTDSRatePattern().GetRecord(TaxCode, WorkingDate) Then
             Dim tp As New bTDSRatePattern With {.TDSNo = TaxCode, .TDSRate = 10, .MinTDSRate = 10, .MaxTDSRate = 10, .Operator_Renamed = 1, .Remarks = "J24"}
@@ -128,6 +128,10 @@ Public Class TdsJobTests
         Dim passed As New bTDSRatePattern
         Assert.True(passed.GetRecord(TaxCode, WorkingDate))
         Assert.Equal(1S, passed.Authorised)
+        Dim freshTds As Short = CShort(Rows("select isnull(max(tdsno), 1999) + 1 from TDSRatePattern where tdsno >= 2000").Rows(0)(0))
+        Dim newTds As New bTDSRatePattern With {.TDSNo = freshTds, .TDSRate = 10, .MinTDSRate = 10, .MaxTDSRate = 10, .Operator_Renamed = 1, .Remarks = "J24"}
+        Assert.True(newTds.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.True(New bTDSRatePattern().GetRecordForRateChange(freshTds, WorkingDate))
 
         ' A pass of a tax code with no pattern authorises nothing and says so.
         Assert.False(New bITaxPattern().PassReject(2, TaxCode + 1000S, WorkingDate, EnumClass.TransactionPassRejectEnum.Pass))
