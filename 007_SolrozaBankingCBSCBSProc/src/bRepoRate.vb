@@ -13,7 +13,7 @@ Public Class bRepoRate : Inherits BusinessCommon
        ''' <summary>
        ''' Open end date given to every new or restored record.
        ''' </summary>
-       Private Const CSTPLRENDDATE As String = "31-Dec-2025"
+       Private Const CSTPLRENDDATE As String = "31-Dec-9999"
 
 	Private mvarPLRNo As Short 'local copy
 	Private mvarPLRRate As Decimal 'local copy
