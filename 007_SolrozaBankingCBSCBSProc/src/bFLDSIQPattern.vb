@@ -17,7 +17,7 @@ Public Class bFlDSIQPattern
     ''' Default ending date for a new pattern entry. It is skipped while blnRateUpdate is set, so a
     ''' rate-change split keeps the ending date it carries over.
     ''' </summary>
-    Private Const CSTFLDSIQENDDATE As String = "31-Dec-2025"
+    Private Const CSTFLDSIQENDDATE As String = "31-Dec-9999"
 
     Private mvarFLDSIQBaseType As Short
     Private mvarFLDSIQType As Short
