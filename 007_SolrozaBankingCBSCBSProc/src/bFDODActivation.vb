@@ -807,7 +807,7 @@ Public Class bFDODActivation
         objBusIntRateMaster.Rate1 = ApplicableIntRate
         objBusIntRateMaster.CreationDate = mWorkingDate
         objBusIntRateMaster.StartingDate = mWorkingDate
-        objBusIntRateMaster.EndingDate = "31-Dec-2025"
+        objBusIntRateMaster.EndingDate = "31-Dec-2099"
         objBusIntRateMaster.InsertUpdateRecord(DataUpdateEnum.Insert)
       End If
     Catch ex As Exception
