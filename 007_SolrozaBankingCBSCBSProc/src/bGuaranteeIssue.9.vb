@@ -405,9 +405,7 @@ Partial Public Class bGuaranteeIssue
                 End If
 
                 blnIsRejectClick = True
-                InsertUpdateRecord(DataUpdateEnum.Update, True)
-
-                RejectExtend = True
+                RejectExtend = InsertUpdateRecord(DataUpdateEnum.Update, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
                 Return False
