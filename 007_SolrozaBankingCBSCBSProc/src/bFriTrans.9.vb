@@ -161,7 +161,10 @@ Partial Public Class bFriTrans
         Dim dr As DataRow
         Dim ErrorInfo As String
         Dim isAccTransfered As Boolean
+        Dim mOldStatus As AccountStatusEnum
+        Dim mOldClosingDate As Object
         Try
+            TransferUnclaimedAc = True
             dFriTrans = New dFriTrans
             dt = dFriTrans.GetRecordsForUnclaimedAccounts(mWorkingDate)
             For Each dr In dt.Rows
@@ -187,14 +190,21 @@ Partial Public Class bFriTrans
                     .Status = 3
                     .AuthoNode = mTerminalId
                     ' The account is closed and its balance moved only after the transfer record
-                    ' inserts. A failed insert leaves the account untouched.
+                    ' inserts. A failed insert leaves the account untouched; a failed move opens
+                    ' the account again as it was and makes the result False.
                     If .InsertUpdateRecord(DataUpdateEnum.Insert) Then
+                        mOldStatus = acc.Status
+                        mOldClosingDate = acc.ClosingDate
                         acc.Status = AccountStatusEnum.AccountClosed
                         acc.ClosingDate = mWorkingDate
                         acc.InsertUpdateRecord(DataUpdateEnum.Update)
                         isAccTransfered = .TransferAccount(.FromAcNo, .ToAcNo, .Amount)
                         If Not isAccTransfered Then
                             ErrorInfo = .ErrorStr
+                            acc.Status = mOldStatus
+                            acc.ClosingDate = mOldClosingDate
+                            acc.InsertUpdateRecord(DataUpdateEnum.Update)
+                            TransferUnclaimedAc = False
                             Continue For
                         End If
                     End If
