@@ -27,7 +27,7 @@ Public Class bGovtChallanMaster
     Public CorrectedNode As Integer
     Public CorrectedBranchCode As Integer
 
-    Private rsMain As New DataTable
+    Private rsMain As DataTable
     Private Const g_modName As String = "Solroza.Banking.CBS.CBSProc.bGovtChallanMaster"
 
     Public Property ChallanNo() As Short
@@ -148,6 +148,8 @@ Public Class bGovtChallanMaster
                 GetRecord(0)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                ' The rows held before are cleared, so the added row is the row 0 that FillRs fills.
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow)
             End If
             If UpdateMode = EnumClass.DataUpdateEnum.Update Then

@@ -161,4 +161,22 @@ Public Class GovernmentJobTests
         Return cr.TrnAuto
     End Function
 
+    ' Two challan types entered from the same screen object, the first on a fresh screen: each is stored
+    ' with its own description and is listed under the sub-heads it allows.
+    <Fact>
+    Public Sub ASecondChallanTypeEnteredFromTheSameScreenIsStoredBesideTheFirst()
+        Client.Run(AddressOf ChallanScenario)
+    End Sub
+
+    Private Shared Sub ChallanScenario()
+        Dim tag As String = "J30" & Guid.NewGuid().ToString("N").Substring(0, 8).ToUpper()
+        Dim screen As New bGovtChallanMaster With {.ChallanDesc = "J30 CHALLAN 280", .GovtHeadAllowed = "30", .GovtSubHeadAllowed = tag,
+            .ReqPANTAN = 1, .MinorHeadAllowed = "200", .CorrectedOpr = 1, .CorrectedNode = 3}
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        screen.ChallanNo = 0 : screen.ChallanDesc = "J30 CHALLAN 281" : screen.ReqPANTAN = 0
+        Assert.True(screen.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim listed As DataTable = New bGovtChallanMaster().GetListBySubHead(tag)
+        Assert.Equal({"J30 CHALLAN 280", "J30 CHALLAN 281"}, listed.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("ChallanDesc"))).OrderBy(Function(d) d).ToArray())
+    End Sub
+
 End Class
