@@ -92,7 +92,7 @@ Public Class bGeneralLedger
         End Try
     End Sub
 
-    Dim rsMain As New DataTable
+    Dim rsMain As DataTable
 
     Public Function GetRecord(ByRef AccountID As Double, Optional ByVal dt As DataTable = Nothing) As Boolean
         Dim objDB As New dGeneralLedger
@@ -124,8 +124,10 @@ Public Class bGeneralLedger
             End If
 
             ' Outside add mode FillRs overwrites the first row already loaded, so GetRecord must
-            ' have found a record before this call.
+            ' have found a record before this call. In add mode the rows held before are
+            ' cleared, so the added row is the row 0 that FillRs fills.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             Call FillRs()

@@ -1612,3 +1612,12 @@ CREATE TABLE FriTransMaster (
   PRIMARY KEY (Auto)
 )
 GO
+-- A ledger head's name with its balance on a date (bGeneralLedger / dGeneralLedger).
+CREATE TABLE GeneralLedger (
+  Acno numeric(18,0) NOT NULL,
+  Name varchar(100),
+  Date datetime,
+  Balance money,
+  PRIMARY KEY (Acno)
+)
+GO

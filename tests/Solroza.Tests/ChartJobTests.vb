@@ -173,4 +173,24 @@ Public Class ChartJobTests
         Assert.Equal(old + 1, CInt(hist.Rows(0)("NewValue")))
     End Sub
 
+    ' Two ledger heads entered from the same screen object, the first on a fresh screen, the second after
+    ' the first was shown again: each is stored with its own name and balance.
+    <Fact>
+    Public Sub J04_ASecondLedgerHeadEnteredAfterTheFirstIsShownIsStoredBesideIt()
+        Client.Run(AddressOf LedgerScenario)
+    End Sub
+
+    Private Shared Sub LedgerScenario()
+        Dim first As Double = CDbl(Rows("select isnull(max(Acno), 1001001000800) + 1 from GeneralLedger").Rows(0)(0))
+        Dim screen As New bGeneralLedger With {.Acno = first, .Name = "J04 LEDGER ONE", .BalDate = #12/14/2026#, .Balance = 1500D}
+        Assert.True(screen.InsertUpdateRecord(DataUpdateEnum.Insert))
+        Assert.True(screen.GetRecord(first))
+        Assert.Equal("J04 LEDGER ONE", screen.Name)
+        screen.Acno = first + 1 : screen.Name = "J04 LEDGER TWO" : screen.Balance = 2500D
+        Assert.True(screen.InsertUpdateRecord(DataUpdateEnum.Insert))
+        Dim stored As DataTable = Rows("select Acno, Name, Balance from GeneralLedger where Acno >= " & first & " order by Acno")
+        Assert.Equal({"J04 LEDGER ONE", "J04 LEDGER TWO"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).ToArray())
+        Assert.Equal({1500D, 2500D}, stored.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Balance"))).ToArray())
+    End Sub
+
 End Class
