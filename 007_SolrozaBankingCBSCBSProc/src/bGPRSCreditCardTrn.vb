@@ -127,7 +127,7 @@ Public Class bGPRSCreditCardTrn
         Dim rsTemp As DataTable 'Shortcut To Access
         rsTemp = rsMain
         Auto = IIf(IsDBNull(rsTemp.Rows(0)("Auto")), 0, rsTemp.Rows(0)("Auto"))
-		CardNo = iif(IsDBNull(rsTemp.Rows(0)("CardNo")),0,rsTemp.Rows(0)("CardNo"))
+		CardNo = iif(IsDBNull(rsTemp.Rows(0)("CardNumber")),0,rsTemp.Rows(0)("CardNumber"))
 		TrnDate = GetDateFromDB(rsTemp.Rows(0)("TrnDate"))
 		Amount = iif(IsDBNull(rsTemp.Rows(0)("Amount")),0,rsTemp.Rows(0)("Amount"))
 		Particulars = iif(IsDBNull(rsTemp.Rows(0)("Particulars")),"",rsTemp.Rows(0)("Particulars"))
@@ -145,7 +145,7 @@ Public Class bGPRSCreditCardTrn
         rsTemp = rsMain
         ' Zero and empty values are stored as DBNull, so a zero CardNo, Amount or CRDR reads back
         ' as 0. Auto is never written here; it is read back after the save.
-        rsTemp.Rows(0)("CardNo") = IIf(CardNo = 0, DBNull.Value, CardNo)
+        rsTemp.Rows(0)("CardNumber") = IIf(CardNo = 0, DBNull.Value, CardNo)
         rsTemp.Rows(0)("TrnDate") = GetDateForDB(TrnDate)
         rsTemp.Rows(0)("Amount") = IIf(Amount = 0, DBNull.Value, Amount)
         rsTemp.Rows(0)("Particulars") = IIf(Particulars = "", DBNull.Value, Particulars)
