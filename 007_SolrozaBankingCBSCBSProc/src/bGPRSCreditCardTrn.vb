@@ -197,9 +197,9 @@ Public Class bGPRSCreditCardTrn
             End If
             FillRs()
             InsertUpdateRecord = True
-            ' objMst is set only by IsValid and cleared after each save. When the caller has
-            ' already run IsValid, the master loaded there is reused and validation is not
-            ' repeated.
+            ' objMst is kept only by an IsValid that passed and cleared after each save. When
+            ' the caller has already run IsValid, the master loaded there is reused and
+            ' validation is not repeated.
             If objMst Is Nothing Then InsertUpdateRecord = IsValid() 'If it is reversal we need not do this.
             ' The card master is saved before the transaction row. The transaction insert runs
             ' only when the master update returns True.
@@ -248,6 +248,9 @@ Public Class bGPRSCreditCardTrn
             End Select
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsValid", gModuleName)
+        Finally
+            ' A master that failed the check is not kept, so the next save checks again.
+            If Not IsValid Then objMst = Nothing
         End Try
     End Function
 

@@ -166,4 +166,27 @@ Public Class CardJobTests
         Assert.Equal(blank.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0471"), blank.ErrorStr)
     End Sub
 
+    ' A mobile-channel credit card with 10000 of credit: a purchase of 12000 is refused, and refused
+    ' again when the same screen saves it a second time; the card's limits stay as they were.
+    <Fact>
+    Public Sub APurchaseAboveTheCardsCreditIsRefusedEachTimeItIsSaved()
+        Client.Run(AddressOf CreditCardScenario)
+    End Sub
+
+    Private Shared Sub CreditCardScenario()
+        Dim cardNo As Decimal = CDec("52" & Now.ToString("MMddHHmmssfff"))
+        Dim card As New bGPRSCreditCardMaster With {.BranchCode = 1001, .CustNo = 1, .CardType = 1, .CardNumber = cardNo, .Currency = "INR",
+            .CreditLimit = 10000D, .AvailableCreditLimit = 10000D, .CashLimit = 2000D, .AvailableCashLimit = 2000D,
+            .ActivationDate = WorkingDate, .ExpiryDate = WorkingDate.AddYears(3), .PaymentDueDate = WorkingDate.AddMonths(1)}
+        Assert.True(card.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim purchase As New bGPRSCreditCardTrn With {.CardNo = cardNo, .TrnDate = WorkingDate, .CRDR = 6, .Amount = 12000D, .Particulars = "J28 PURCHASE"}
+        Assert.False(purchase.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Assert.Equal("Available Credit Limit is 10000.00", purchase.ErrorStr)
+        Assert.False(purchase.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim back As New bGPRSCreditCardMaster
+        Assert.True(back.GetRecordByCardNo(cardNo))
+        Assert.Equal(10000D, back.AvailableCreditLimit)
+        Assert.Empty(Rows("select Auto from GPRSCreditCardTrn where CardNumber = '" & cardNo & "'").Rows)
+    End Sub
+
 End Class
