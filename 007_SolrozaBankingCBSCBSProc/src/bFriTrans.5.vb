@@ -340,6 +340,7 @@ NextData:
 
 				Next
 			End With
+			Return True
 		Catch ex As Exception
 			dtSquareOff = Nothing
 			rsPointer = Nothing

@@ -317,4 +317,25 @@ Public Class DayEndJobTests
         Assert.True(autho.PassTransferBatch(how, scroll, Branch), autho.ErrorStr)
     End Sub
 
+    ' The day end's cancel square-off run over the pointer entries sent to the gateway: an entry whose
+    ' cancel pair is not at the remitting branch posts nothing, and the run reports that it went through.
+    <Fact>
+    Public Sub TheCancelSquareOffRunReportsSuccess()
+        Client.Run(AddressOf CancelSquareOffScenario)
+    End Sub
+
+    Private Shared Sub CancelSquareOffScenario()
+        Dim auto As Integer = CInt(Rows("select isnull(max(Auto), 0) + 1 from PointerTransactions").Rows(0)(0))
+        Dim db As New Db
+        db.Execute("insert into PointerTransactions (Auto, TrnDate, BranchCode, RemBrCode, Acno, CrDr, Amount, SendToGateway, Status) values (" &
+                   auto & ", '20261214', 1001, 1002, 1001001000001, 3, 400, 1, 0)")
+        Try
+            Dim run As New bFriTrans With {.WorkingDate = WorkingDate, .NodeID = 3, .UserId = 1}
+            Assert.True(run.GenerateCancelPointerSQROFFEntries(1))
+            Assert.Empty(Rows("select Auto from DailyTransactions where Particulars = 'Cancel Square OFF Entry' and AcNo = 1001001000001").Rows)
+        Finally
+            db.Execute("delete from PointerTransactions where Auto = " & auto)
+        End Try
+    End Sub
+
 End Class
