@@ -284,6 +284,7 @@ NextRecord:
                     .InsertUpdateRecord(DataUpdateEnum.Update)
                 End With
             Next
+            Return True
         Catch ex As Exception
             Throw LANVOVEXError(ex, "BaddebtProvision", g_modName)
         Finally

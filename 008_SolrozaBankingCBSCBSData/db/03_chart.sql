@@ -359,7 +359,7 @@ CREATE TABLE AccountType (
 )
 GO
 -- Branch parameters of an account type: dAccountTypeBR.GetRecord reads by code, BranchCode, CurrencyCode;
--- bAccountTypeBr inserts and updates through UpdateDataTable.
+-- bAccountTypeBr inserts and updates through UpdateDataTable; the bad-debt provision (dFriTrans) reads LastProvAmt.
 CREATE TABLE AccountTypeBranchParameters (
   Code smallint NOT NULL,
   BranchCode int NOT NULL,
@@ -475,6 +475,7 @@ CREATE TABLE AccountTypeBranchParameters (
   ChkFolioForSBInt smallint,
   MaxFolioForSBInt smallint,
   IntroEligiblePeriod smallint,
+  LastProvAmt money,
   PRIMARY KEY (Code, BranchCode, CurrencyCode)
 )
 GO

@@ -318,9 +318,10 @@ Public Class DayEndJobTests
     End Sub
 
     ' The day end's cancel square-off run over the pointer entries sent to the gateway: an entry whose
-    ' cancel pair is not at the remitting branch posts nothing, and the run reports that it went through.
+    ' cancel pair is not at the remitting branch posts nothing, and the run reports that it went through;
+    ' so does the bad-debt provision run on a day when no loan type's provision is due.
     <Fact>
-    Public Sub TheCancelSquareOffRunReportsSuccess()
+    Public Sub TheDayEndPostingRunsReportSuccess()
         Client.Run(AddressOf CancelSquareOffScenario)
     End Sub
 
@@ -333,6 +334,7 @@ Public Class DayEndJobTests
             Dim run As New bFriTrans With {.WorkingDate = WorkingDate, .NodeID = 3, .UserId = 1}
             Assert.True(run.GenerateCancelPointerSQROFFEntries(1))
             Assert.Empty(Rows("select Auto from DailyTransactions where Particulars = 'Cancel Square OFF Entry' and AcNo = 1001001000001").Rows)
+            Assert.True(run.BaddebtProvision(#1/1/2000#))
         Finally
             db.Execute("delete from PointerTransactions where Auto = " & auto)
         End Try
