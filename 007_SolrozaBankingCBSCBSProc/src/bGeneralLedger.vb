@@ -119,12 +119,12 @@ Public Class bGeneralLedger
         Try
             objDB = New dGeneralLedger
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                Call GetRecord(Acno)
+                rsMain = objDB.GetRecord(Acno)
             End If
 
-            ' Outside add mode FillRs overwrites the first row already loaded, so GetRecord must
-            ' have found a record before this call. In add mode the rows held before are
+            ' Outside add mode FillRs overwrites the first row, the stored record loaded by
+            ' GetRecord or, where nothing was loaded, read above without touching the
+            ' properties the caller set. In add mode the rows held before are
             ' cleared, so the added row is the row 0 that FillRs fills.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
                 rsMain.Rows.Clear()

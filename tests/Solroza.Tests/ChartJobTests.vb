@@ -188,9 +188,12 @@ Public Class ChartJobTests
         Assert.Equal("J04 LEDGER ONE", screen.Name)
         screen.Acno = first + 1 : screen.Name = "J04 LEDGER TWO" : screen.Balance = 2500D
         Assert.True(screen.InsertUpdateRecord(DataUpdateEnum.Insert))
+        ' The first head corrected from a fresh screen, without showing it first, keeps the values entered.
+        Dim edit As New bGeneralLedger With {.Acno = first, .Name = "J04 LEDGER ONE RENAMED", .BalDate = #12/14/2026#, .Balance = 1600D}
+        Assert.True(edit.InsertUpdateRecord(DataUpdateEnum.Update))
         Dim stored As DataTable = Rows("select Acno, Name, Balance from GeneralLedger where Acno >= " & first & " order by Acno")
-        Assert.Equal({"J04 LEDGER ONE", "J04 LEDGER TWO"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).ToArray())
-        Assert.Equal({1500D, 2500D}, stored.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Balance"))).ToArray())
+        Assert.Equal({"J04 LEDGER ONE RENAMED", "J04 LEDGER TWO"}, stored.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("Name"))).ToArray())
+        Assert.Equal({1600D, 2500D}, stored.Rows.Cast(Of DataRow).Select(Function(r) CDec(r("Balance"))).ToArray())
     End Sub
 
 End Class
