@@ -127,7 +127,7 @@ Public Class bGPRSCreditCardTrn
         Dim rsTemp As DataTable 'Shortcut To Access
         rsTemp = rsMain
         Auto = IIf(IsDBNull(rsTemp.Rows(0)("Auto")), 0, rsTemp.Rows(0)("Auto"))
-		CardNo = iif(IsDBNull(rsTemp.Rows(0)("CardNo")),0,rsTemp.Rows(0)("CardNo"))
+		CardNo = iif(IsDBNull(rsTemp.Rows(0)("CardNumber")),0,rsTemp.Rows(0)("CardNumber"))
 		TrnDate = GetDateFromDB(rsTemp.Rows(0)("TrnDate"))
 		Amount = iif(IsDBNull(rsTemp.Rows(0)("Amount")),0,rsTemp.Rows(0)("Amount"))
 		Particulars = iif(IsDBNull(rsTemp.Rows(0)("Particulars")),"",rsTemp.Rows(0)("Particulars"))
@@ -145,7 +145,7 @@ Public Class bGPRSCreditCardTrn
         rsTemp = rsMain
         ' Zero and empty values are stored as DBNull, so a zero CardNo, Amount or CRDR reads back
         ' as 0. Auto is never written here; it is read back after the save.
-        rsTemp.Rows(0)("CardNo") = IIf(CardNo = 0, DBNull.Value, CardNo)
+        rsTemp.Rows(0)("CardNumber") = IIf(CardNo = 0, DBNull.Value, CardNo)
         rsTemp.Rows(0)("TrnDate") = GetDateForDB(TrnDate)
         rsTemp.Rows(0)("Amount") = IIf(Amount = 0, DBNull.Value, Amount)
         rsTemp.Rows(0)("Particulars") = IIf(Particulars = "", DBNull.Value, Particulars)
@@ -197,9 +197,9 @@ Public Class bGPRSCreditCardTrn
             End If
             FillRs()
             InsertUpdateRecord = True
-            ' objMst is set only by IsValid and cleared after each save. When the caller has
-            ' already run IsValid, the master loaded there is reused and validation is not
-            ' repeated.
+            ' objMst is kept only by an IsValid that passed and cleared after each save. When
+            ' the caller has already run IsValid, the master loaded there is reused and
+            ' validation is not repeated.
             If objMst Is Nothing Then InsertUpdateRecord = IsValid() 'If it is reversal we need not do this.
             ' The card master is saved before the transaction row. The transaction insert runs
             ' only when the master update returns True.
@@ -248,6 +248,9 @@ Public Class bGPRSCreditCardTrn
             End Select
         Catch ex As Exception
             Throw LANVOVEXError(ex, "IsValid", gModuleName)
+        Finally
+            ' A master that failed the check is not kept, so the next save checks again.
+            If Not IsValid Then objMst = Nothing
         End Try
     End Function
 

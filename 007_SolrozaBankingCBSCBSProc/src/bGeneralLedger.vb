@@ -92,7 +92,7 @@ Public Class bGeneralLedger
         End Try
     End Sub
 
-    Dim rsMain As New DataTable
+    Dim rsMain As DataTable
 
     Public Function GetRecord(ByRef AccountID As Double, Optional ByVal dt As DataTable = Nothing) As Boolean
         Dim objDB As New dGeneralLedger
@@ -119,13 +119,15 @@ Public Class bGeneralLedger
         Try
             objDB = New dGeneralLedger
             If rsMain Is Nothing Then
-                rsMain = New DataTable
-                Call GetRecord(Acno)
+                rsMain = objDB.GetRecord(Acno)
             End If
 
-            ' Outside add mode FillRs overwrites the first row already loaded, so GetRecord must
-            ' have found a record before this call.
+            ' Outside add mode FillRs overwrites the first row, the stored record loaded by
+            ' GetRecord or, where nothing was loaded, read above without touching the
+            ' properties the caller set. In add mode the rows held before are
+            ' cleared, so the added row is the row 0 that FillRs fills.
             If UpdateMode = EnumClass.DataUpdateEnum.Insert Then
+                rsMain.Rows.Clear()
                 rsMain.Rows.Add(rsMain.NewRow())
             End If
             Call FillRs()

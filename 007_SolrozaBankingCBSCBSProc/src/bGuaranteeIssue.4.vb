@@ -350,9 +350,9 @@ Skipvouchers:
                             blnStatus = False
                         End If
 
-                        ' Vouchers are posted only when SkipBGIssueVouchers is 0. Their
-                        ' outcome sets the final blnStatus.
-                        If Val(ConfigurationManager.AppSettings("SkipBGIssueVouchers") & "") = 0 Then
+                        ' Vouchers are posted only when the guarantee was authorised above and
+                        ' SkipBGIssueVouchers is 0. Their outcome sets the final blnStatus.
+                        If blnStatus AndAlso Val(ConfigurationManager.AppSettings("SkipBGIssueVouchers") & "") = 0 Then
                             If PostAcEntriesOnBGIssue() Then
                                 blnStatus = True
                             Else
@@ -535,8 +535,7 @@ Exit_Function:
                 CancelSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Issued
                 CancelAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.Update, True)
-                Return True
+                Return InsertUpdateRecord(DataUpdateEnum.Update, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
                 Return False
@@ -604,8 +603,7 @@ Exit_Function:
                 RevokeSupervisor = pSupervisor
                 Status = eGuaranteeStatus.Issued
                 RevokeAuthorised = 1
-                InsertUpdateRecord(DataUpdateEnum.Update, True)
-                Return True
+                Return InsertUpdateRecord(DataUpdateEnum.Update, True)
             Else
                 ErrorStr = GetBusinessMessage(BusinessResource.CommonResource, "Msg0028")
             End If

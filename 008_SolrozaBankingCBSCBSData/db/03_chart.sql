@@ -359,7 +359,7 @@ CREATE TABLE AccountType (
 )
 GO
 -- Branch parameters of an account type: dAccountTypeBR.GetRecord reads by code, BranchCode, CurrencyCode;
--- bAccountTypeBr inserts and updates through UpdateDataTable.
+-- bAccountTypeBr inserts and updates through UpdateDataTable; the bad-debt provision (dFriTrans) reads LastProvAmt.
 CREATE TABLE AccountTypeBranchParameters (
   Code smallint NOT NULL,
   BranchCode int NOT NULL,
@@ -475,6 +475,7 @@ CREATE TABLE AccountTypeBranchParameters (
   ChkFolioForSBInt smallint,
   MaxFolioForSBInt smallint,
   IntroEligiblePeriod smallint,
+  LastProvAmt money,
   PRIMARY KEY (Code, BranchCode, CurrencyCode)
 )
 GO
@@ -1610,5 +1611,14 @@ CREATE TABLE FriTransMaster (
   TransferIndicator varchar(10),
   IsReverse smallint,
   PRIMARY KEY (Auto)
+)
+GO
+-- A ledger head's name with its balance on a date (bGeneralLedger / dGeneralLedger).
+CREATE TABLE GeneralLedger (
+  Acno numeric(18,0) NOT NULL,
+  Name varchar(100),
+  Date datetime,
+  Balance money,
+  PRIMARY KEY (Acno)
 )
 GO

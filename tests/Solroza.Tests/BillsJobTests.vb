@@ -581,6 +581,157 @@ Public Class BillsJobTests
             .CurrencyCode = "INR", .Operator_Renamed = 1}
     End Function
 
+    ' A guarantee's invocation passed after the branch's day end (the branch locked): its contra vouchers
+    ' are refused, and so is the pass, with the voucher's own message.
+    <Fact>
+    Public Sub AnInvocationPassedAfterTheBranchIsLockedIsRefused()
+        Client.Run(AddressOf LockedInvokeScenario)
+    End Sub
+
+    Private Shared Sub LockedInvokeScenario()
+        Dim sb As Double, bgAc As Double
+        Dim no As Integer = PassedGuarantee("J22 INVOKE", sb, bgAc)
+        Dim inv As New bGuaranteeIssue
+        Assert.True(inv.GetRecord(bgAc, no))
+        inv.Status = EnumClass.eGuaranteeStatus.Invoked : inv.InvokeOperator = 1
+        Assert.True(inv.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update), inv.ErrorStr)
+        Dim db As New Db()
+        Dim pass As New bGuaranteeIssue
+        Dim passed As Boolean
+        db.Execute("update branchmaster set systemlock = 1 where code = " & Br)
+        Try
+            passed = pass.PassInvoke(bgAc, no, 2)
+        Finally
+            db.Execute("update branchmaster set systemlock = 0 where code = " & Br)
+        End Try
+        Assert.False(passed)
+        Assert.StartsWith(pass.GetBusinessMessage(BusinessCommon.BusinessResource.TransResource, "Trn0015") & "|", pass.ErrorStr)
+        Assert.Equal(0, Rows("select * from dailytransactions where particulars = ' Contra for BG Invoke Against " & bgAc & "'").Rows.Count)
+    End Sub
+
+    ' A guarantee limit entered with a new guarantee account is passed with the account; where the customer
+    ' has no credit line for it, the pass is refused with the code's own message.
+    <Fact>
+    Public Sub ANewAccountsGuaranteeLimitWithoutACreditLineIsNotPassed()
+        Client.Run(AddressOf LimitWithoutLineScenario)
+    End Sub
+
+    Private Shared Sub LimitWithoutLineScenario()
+        FourDigitBranch(Br, "J22 BRANCH")
+        Dim bgAc As Double = OpenAccountAt(Br, "J22 NO LINE BG")
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 50000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1),
+            .Operator_Renamed = 1, .IsEntryFromNewAcOpen = True}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Dim pass As New bGuaranteeLimit With {.IsEntryFromNewAcOpen = True}
+        Assert.False(pass.Pass(bgAc, 1, 2))
+        Assert.Equal(pass.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0766") & "|", pass.ErrorStr)
+    End Sub
+
+    ' A guarantee of 100000 of type J22 on a new guarantee account under a passed limit of 200000, with 10%
+    ' margin from a funded SB account (the reference account), entered and passed. Returns its number.
+    Private Shared Function PassedGuarantee(ByVal name As String, ByRef sb As Double, ByRef bgAc As Double) As Integer
+        FourDigitBranch(Br, "J22 BRANCH")
+        CreatePostingProcedures()
+        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
+        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
+        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
+        OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
+        Dim ctrl As New bGuaranteeCtrl
+        If Not ctrl.GetRecord("J22") Then Assert.True(NewGuaranteeType().InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        sb = OpenAccountAt(Br, name)
+        TransferAt(Br, IncomeHead, sb, 20000D, "J22 MARGIN MONEY")
+        bgAc = OpenAccountAt(Br, name & " BG")
+        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
+            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
+        Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(bg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), bg.ErrorStr)
+        Dim passIssue As New bGuaranteeIssue
+        Assert.True(passIssue.PassIssue(bgAc, bg.GuaranteeNo, 2, 3), passIssue.ErrorStr)
+        Return bg.GuaranteeNo
+    End Function
+
+    <Fact>
+    Public Sub AGuaranteeLoadedAfterAnotherShowsOnlyItsOwnRepaymentSchedule()
+        Client.Run(AddressOf GuaranteeRecordsScenario)
+    End Sub
+
+    ' Under a guarantee limit of 200000 on a fresh account (J22's guarantee type), a deferred payment
+    ' guarantee of 50000 repaid in two instalments and a plain guarantee of 40000 are entered. One screen
+    ' shows the deferred one, then the plain one: the plain one shows no repayment schedule.
+    Private Shared Sub GuaranteeRecordsScenario()
+        Dim bgAc As Double = GuaranteeAccountUnderLimit("J22 BUILDER BG")
+        Dim dpg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 50000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = EnumClass.eGuaranteeType.DeferredPaymentGuarantee, .VoucherType = "J22",
+            .GrntPeriodMM = 6, .EffectiveDate = WorkingDate, .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7),
+            .DPGRepaySchd = "25000^" & WorkingDate.AddMonths(3).ToString("yyyy-MM-dd") & "|25000^" & WorkingDate.AddMonths(6).ToString("yyyy-MM-dd"),
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(dpg.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), dpg.ErrorStr)
+        Dim plain As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 40000D,
+            .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
+            .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7),
+            .Status = EnumClass.eGuaranteeStatus.Issued, .Operator_Renamed = 1, .EntryNode = 3}
+        Assert.True(plain.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), plain.ErrorStr)
+
+        Dim shown As New bGuaranteeIssue
+        Assert.True(shown.GetRecord(bgAc, dpg.GuaranteeNo))
+        Assert.Contains("25000", shown.DPGRepaySchd)
+        Assert.True(shown.GetRecord(bgAc, plain.GuaranteeNo))
+        Assert.Equal("", shown.DPGRepaySchd & "")
+        ' Its commission appropriation reverted on a cancel: with no charge to revert, reported done.
+        Assert.True(shown.RevertGuaranteeAppropriation(3))
+
+        ' A deed kept with the plain guarantee, then renamed from a fresh screen that did not load it first:
+        ' the new name and content are stored. Shown again, then a second deed added on the same screen:
+        ' numbered 2, the first left as it was.
+        Dim deed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileName = "J22 DRAFT.PDF", .Document = New Byte() {37, 80, 68, 70}}
+        Assert.True(deed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim renamed As New bGuaranteeDocument With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = plain.GuaranteeNo, .FileNumber = 1S, .FileName = "J22 SIGNED.PDF", .Document = New Byte() {37, 80, 68, 70, 49}}
+        Assert.True(renamed.InsertUpdateRecord(EnumClass.DataUpdateEnum.Update))
+        Dim kept As New bGuaranteeDocument
+        Assert.True(kept.GetRecord(bgAc, plain.GuaranteeNo, 1S))
+        Assert.Equal("J22 SIGNED.PDF", kept.FileName)
+        Assert.Equal(New Byte() {37, 80, 68, 70, 49}, CType(kept.Document, Byte()))
+        kept.FileName = "J22 BOND.PDF" : kept.Document = New Byte() {66}
+        Assert.True(kept.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim first As New bGuaranteeDocument, second As New bGuaranteeDocument
+        Assert.True(first.GetRecord(bgAc, plain.GuaranteeNo, 1S))
+        Assert.True(second.GetRecord(bgAc, plain.GuaranteeNo, 2S))
+        Assert.Equal({"J22 SIGNED.PDF", "J22 BOND.PDF"}, {first.FileName, second.FileName})
+    End Sub
+
+    ' A fresh account with a credit line and a guarantee limit of 200000 on it, passed, under J22's
+    ' guarantee type and heads (entered once).
+    Private Shared Function GuaranteeAccountUnderLimit(ByVal name As String) As Double
+        FourDigitBranch(Br, "J22 BRANCH")
+        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
+        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
+        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
+        Dim ctrl As New bGuaranteeCtrl
+        If Not ctrl.GetRecord("J22") Then Assert.True(NewGuaranteeType().InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim bgAc As Double = OpenAccountAt(Br, name)
+        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
+        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
+            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
+        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
+        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
+        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
+            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
+        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
+        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
+        Return bgAc
+    End Function
+
     <Fact>
     Public Sub RejectingPendingBillCollectionsLeavesThePassedOnesPassed()
         Client.Run(AddressOf BillCollectionScenario)

@@ -7,7 +7,8 @@ Imports Solroza.Banking.CBS.Enums
 ' slab of 12 months (bFDInterestRate) read by the deposit's FindRate, and one in two amount bands; two fixed deposits (10000 for 12
 ' months, 5000 for 6) on FD accounts with the rate and maturity the code computes, saved and read back;
 ' a matured deposit renewed at the pattern's rate; a series of FD receipts taken into stock and passed, and a
-' branch's share of it;
+' branch's share of it; an overdraft against an FD activated at the rate entered for it; a reprint reason, and a
+' rejected reprint request that stops another;
 ' at the deposit branch, two FDs opened from SB by transfer, a month end's interest provision (bFDInterest)
 ' and the older one's premature closure values.
 Public Class DepositJobTests
@@ -210,6 +211,51 @@ Public Class DepositJobTests
         Assert.False(beyond.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         Assert.Equal(String.Format(beyond.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0466"), start + 99) & "|", beyond.ErrorStr)
         Assert.Equal(0, New dFDBranchStock().GetRecord(0, "select * from fdbranchstock where series='J16' and endingno=" & (start + 199)).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnODAgainstAnFDIsActivatedAtTheRateEnteredForIt()
+        Client.Run(AddressOf ActivationScenario)
+    End Sub
+
+    ' An overdraft of 8000 against an FD (rate 7.5, OD rate 9.5) entered at a rate of 11 (rate type 3,
+    ' bFDODActivation.CreateFDODActivation): the batch row keeps 11, the rate its authorisation applies.
+    Private Shared Sub ActivationScenario()
+        Dim cust As Integer = NewCustomer(1001, "KAVYA NAIR", "MS")
+        Dim od As Double = OpenAccountAt(1001, "KAVYA NAIR", 10, cust, Checker())
+        Dim fd As Double = OpenAccountAt(1001, "KAVYA NAIR", 20, cust, Checker())
+        Dim act As New bFDODActivation With {.Acno = od, .BranchCode = 1001, .CustNo = cust, .BankCrLineNo = 1, .FDODInd = 1,
+            .InterestTypeInd = 3, .InterestRate = 11, .Operator_Renamed = 1}
+        Dim dep As New bFDODActivation.FDODData With {.dblDepAcno = fd, .intDepNo = 1, .CrDepAmt = 10000D, .crDepIntRate = 7.5,
+            .crAvailAmt = 9000D, .crActivatedAmt = 8000D, .crDepODRate = 9.5D, .Margin = 10D}
+        Assert.True(act.CreateFDODActivation({dep}))
+        Dim row As New bFDODActivationTable
+        Assert.True(row.GetRecord(CInt(New Db().Scalar("select max(BatchID) from FDODActivation where Acno = " & od)), 1))
+        Assert.Equal(8000D, row.ActivateAmt)
+        Assert.Equal(11D, row.FDODIntRate)
+    End Sub
+
+    <Fact>
+    Public Sub AReprintReasonIsEnteredAndARejectedReprintRequestStopsAnother()
+        Client.Run(AddressOf ReprintScenario)
+    End Sub
+
+    ' A reason for reprinting FD receipts entered on a fresh object (bFDReprintReason) and read back; a reprint
+    ' request for a deposit, rejected by the checker (bFDReprint.PassReject): a new request for the deposit is
+    ' refused with the message for a rejected one.
+    Private Shared Sub ReprintScenario()
+        Dim code As Short = CShort(New Db().Scalar("select isnull(max(FDPrintCode),0)+1 from FDReprintReason"))
+        Assert.True(New bFDReprintReason With {.FDPrintCode = code, .FDPrintReason = "RECEIPT TORN", .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim reason As New bFDReprintReason
+        Assert.True(reason.GetRecord(code))
+        Assert.Equal("RECEIPT TORN", reason.FDPrintReason)
+        Dim fd As Double = OpenAccountAt(1001, "NEHA JOSHI", 20, NewCustomer(1001, "NEHA JOSHI", "MS"), Checker(), True)
+        Assert.True(New bFDReprint With {.Acno = fd, .DepositNo = 1, .ReprintCode = code, .Remark = "RECEIPT TORN", .Operator_Renamed = 1}.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
+        Dim auto As Integer = CInt(New Db().Scalar("select max(Auto) from FDReprint where Acno = " & fd))
+        Assert.True(New bFDReprint().PassReject(Checker(), auto, EnumClass.TransactionPassRejectEnum.Reject))
+        Dim again As New bFDReprint With {.Acno = fd, .DepositNo = 1, .ReprintCode = code, .Operator_Renamed = 1}
+        Assert.False(again.IsValid())
+        Assert.Contains(again.GetBusinessMessage(BusinessCommon.BusinessResource.CommonResource, "Msg0665") & "|", again.ErrorStr)
     End Sub
 
     <Fact>
