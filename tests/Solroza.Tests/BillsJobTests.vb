@@ -631,26 +631,11 @@ Public Class BillsJobTests
     ' A guarantee of 100000 of type J22 on a new guarantee account under a passed limit of 200000, with 10%
     ' margin from a funded SB account (the reference account), entered and passed. Returns its number.
     Private Shared Function PassedGuarantee(ByVal name As String, ByRef sb As Double, ByRef bgAc As Double) As Integer
-        FourDigitBranch(Br, "J22 BRANCH")
+        bgAc = GuaranteeAccountUnderLimit(name & " BG")
         CreatePostingProcedures()
-        OpenHead(BgLiabilityHead, "J22 BG LIABILITY", Br)
-        OpenHead(BgAssetHead, "J22 BG CONTRA ASSET", Br)
-        OpenHead(BgMarginHead, "J22 BG MARGIN", Br)
         OpenHead(IncomeHead, "J22 BILLS INCOME", Br)
-        Dim ctrl As New bGuaranteeCtrl
-        If Not ctrl.GetRecord("J22") Then Assert.True(NewGuaranteeType().InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert))
         sb = OpenAccountAt(Br, name)
         TransferAt(Br, IncomeHead, sb, 20000D, "J22 MARGIN MONEY")
-        bgAc = OpenAccountAt(Br, name & " BG")
-        Dim custNo As Integer = New bAccounts().gCustomerID(bgAc)
-        Dim line As New bCustomerCreditLine With {.CustNo = custNo, .BankCrLineNo = LimitJobTests.BankCreditLine(), .BranchCode = Br,
-            .Amount = 500000D, .Startdate = WorkingDate, .EndDate = WorkingDate.AddYears(1), .OperatorID = 1, .Authorised = 1}
-        Assert.True(line.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), line.ErrorString)
-        Assert.True(New bCustomerCreditLine().PassCrLine(1S, custNo, 2S))
-        Dim limit As New bGuaranteeLimit With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .GuaranteeLineNo = 1, .AllowFavourChange = 1,
-            .Favouring = "J22 PORT TRUST", .Limit = 200000D, .LimitSanctionDate = WorkingDate, .LimitExpiryDate = WorkingDate.AddYears(1), .Operator_Renamed = 1}
-        Assert.True(limit.InsertUpdateRecord(EnumClass.DataUpdateEnum.Insert), limit.ErrorStr)
-        Assert.True(New bGuaranteeLimit().Pass(bgAc, 1, 2))
         Dim bg As New bGuaranteeIssue With {.BranchCode = Br, .AcNo = bgAc, .LimitNo = 1, .IssueDate = WorkingDate, .Amount = 100000D,
             .Favouring = "J22 PORT TRUST", .GuaranteeType = 1, .VoucherType = "J22", .GrntPeriodMM = 6, .EffectiveDate = WorkingDate,
             .ExpiryDate = WorkingDate.AddMonths(6), .ClaimExpiryDate = WorkingDate.AddMonths(7), .MarginPct = 10D, .ReferenceAcNo = sb,
